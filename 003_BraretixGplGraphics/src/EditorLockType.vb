@@ -1,0 +1,13 @@
+Public Enum EditorLockType
+    NoLock = 0
+
+    LockShapeMove = 1 << 0
+    LockShapeResize = 1 << 1
+
+    LockLinkCreation = 1 << 2
+
+    ''' <summary>
+    ''' LockAll is 7: all three lock bits set.
+    ''' </summary>
+    LockAll = LockShapeMove Or LockShapeResize Or LockLinkCreation
+End Enum

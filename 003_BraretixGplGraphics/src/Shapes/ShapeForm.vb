@@ -1,0 +1,14 @@
+Namespace Shapes
+
+    ''' <summary>
+    ''' Members take implicit values from 0, so Rectangle is the default.
+    ''' </summary>
+    Public Enum ShapeForm
+        Rectangle
+        ForwardFlag
+        BackwardFlag
+        ForwardTag
+        BackwardTag
+    End Enum
+
+End Namespace

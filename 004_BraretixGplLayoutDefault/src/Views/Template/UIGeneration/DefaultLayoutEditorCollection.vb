@@ -1,0 +1,21 @@
+Imports Braretix.Gpl.Layout.Default.Views.Template.Editors
+Imports Braretix.Shared.Properties
+
+Namespace Views.Template.UIGeneration
+
+
+    ''' <summary>
+    ''' Collection of DefaultLayoutEditorCollectionElement containers; it adds nothing to the base
+    ''' class.
+    ''' </summary>
+    Public Class DefaultLayoutEditorCollection
+        Inherits ObjectPropertyContainerCollection(Of DefaultLayoutEditorCollectionElement)
+
+
+        Public Sub New()
+            MyBase.New()
+        End Sub
+    End Class
+
+
+End Namespace

@@ -1,0 +1,9 @@
+Namespace Model.Configuration.IP.NLight
+    ''' <summary>
+    ''' Manual is zero, so an unset mode reads as Manual.
+    ''' </summary>
+    Public Enum NLightResourceConfigurationMode
+        Manual = 0
+        Auto
+    End Enum
+End Namespace

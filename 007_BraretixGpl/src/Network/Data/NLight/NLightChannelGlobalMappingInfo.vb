@@ -1,0 +1,71 @@
+Imports System.Xml
+
+Imports Braretix.Shared.Xml
+
+
+Namespace Network.Data.NLight
+''' <summary>
+'''   Represents an nLight channel global mapping information linking a physical channel to an nLight device.
+''' </summary>
+Public Class NLightChannelGlobalMappingInfo
+#Region "Constants"
+
+   ''' <summary>
+   ''' Reading and writing share these attribute names so that a written node can be read back. The
+   ''' XPath in ReadFromXmlNode repeats them literally and must change with them.
+   ''' </summary>
+   Private Const XmlGlobalIdentifierName As String = "globalId"
+   Private Const XmlDeviceIdentifierName As String = "deviceId"
+
+#End Region
+
+#Region "Properties"
+
+   ''' <summary>
+   ''' Gets or sets the channel global identifier
+   ''' </summary>
+   Public Property GlobalIdentifier As String
+
+   ''' <summary>
+   '''   Gets or sets the channel device identifier.
+   ''' </summary>
+   ''' <value>
+   ''' The channel device identifier.
+   ''' </value>
+   Public Property DeviceIdentifier As String
+
+#End Region
+
+#Region "Public methods"
+
+   ''' <summary>
+   '''   Loads this instance from the specified <see cref="XmlNode"/>.
+   ''' </summary>
+   Public Sub ReadFromXmlNode(node As XmlNode)
+      ' Both attributes are required. A missing one throws an XmlException that names the element
+      ' path, but an empty value is accepted.
+      Dim globalIdAttribute As XmlNode = node.SelectSingleNode("@globalId")
+      If globalIdAttribute Is Nothing Then Throw New XmlException(String.Format("Missing '{0}' attribute in xml element {1}", XmlGlobalIdentifierName, XmlTools.GetNodeAbsolutePath(node)))
+      GlobalIdentifier = globalIdAttribute.Value
+
+
+      ' GlobalIdentifier is already set when this check fails, so a failure here leaves the
+      ' instance half loaded.
+      Dim deviceIdAttribute As XmlNode = node.SelectSingleNode("@deviceId")
+      If deviceIdAttribute Is Nothing Then Throw New XmlException(String.Format("Missing '{0}' attribute in xml element {1}", XmlDeviceIdentifierName, XmlTools.GetNodeAbsolutePath(node)))
+      DeviceIdentifier = deviceIdAttribute.Value
+
+   End Sub
+
+   ''' <summary>
+   '''   Writes specified node.
+   ''' </summary>
+   Public Sub WriteToXmlNode(node As XmlNode)
+      XmlTools.SetAttributeValue(XmlGlobalIdentifierName, node, GlobalIdentifier)
+      XmlTools.SetAttributeValue(XmlDeviceIdentifierName, node, DeviceIdentifier)
+   End Sub
+
+#End Region
+
+End Class
+End Namespace

@@ -1,0 +1,13 @@
+''' <summary>
+''' Undefined and NotOnline are negative, so they never equal a device status code from 0 up.
+''' </summary>
+Public Enum DeviceStatus
+    Undefined = -2
+    NotOnline = -1
+    Operational = 0
+    OperationalReadOnly = 1
+    DownloadRequired = 2
+    DownloadInProgress = 3
+    NonOperational = 4
+    BackupInProgress = 5
+End Enum

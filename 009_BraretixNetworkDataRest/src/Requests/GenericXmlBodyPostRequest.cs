@@ -1,0 +1,41 @@
+using RestSharp;
+using Braretix.Network.Data.Rest.Attributes;
+using Braretix.Network.Data.Rest.Enumerations;
+
+
+namespace Braretix.Network.Data.Rest.Requests
+{
+    /// <summary>
+    /// A POST to any path with a caller-built XML string as the body.
+    /// </summary>
+    [Method(Method.POST)]
+    [ResourcePath("{ResourcePath}")]
+    [TimeOut("{TimeOut}")]
+    [Body("BodyXml", BodyType.XmlString)]
+    public class GenericXmlBodyPostRequest
+    {
+        public string ResourcePath
+        {
+            get;
+            set;
+        }
+
+        public int TimeOut
+        {
+            get;
+            set;
+        }
+
+        public string BodyXml
+        {
+            get;
+            set;
+        }
+
+        public GenericXmlBodyPostRequest()
+        {
+            // A value of -1 leaves the request timeout unchanged.
+            TimeOut = -1;
+        }
+    }
+}

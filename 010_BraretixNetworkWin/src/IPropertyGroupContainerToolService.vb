@@ -1,0 +1,33 @@
+Option Explicit On 
+Option Infer Off
+Option Strict On
+
+''' <summary>
+''' Manages tools exposed by a <see cref="IPropertyGroupContainer"/>.
+''' </summary>
+''' <remarks></remarks>
+Public Interface IPropertyGroupContainerToolService
+
+
+  ''' <summary>
+  ''' Registers tools available in <see cref="IPropertyGroupContainer.Tools"/>.
+  ''' </summary>
+  ''' <param name="container">Owner of <see cref="IPropertyGroupContainer.Tools"/> to "Register".</param>
+  ''' <remarks></remarks>
+  Sub RegisterPropertyGroupContainerTools(container As IPropertyGroupContainer)
+
+  ''' <summary>
+  ''' Unregisters tools exposed by <see cref="IPropertyGroupContainer.Tools"/>.
+  ''' </summary>
+  ''' <param name="container">Owner of <see cref="IPropertyGroupContainer.Tools"/> to "Unregister".</param>
+  ''' <remarks></remarks>
+  Sub UnregisterPropertyGroupContainerTools(container As IPropertyGroupContainer)
+
+  ''' <summary>
+  ''' Updates the status of all tools exposed by <see cref="IPropertyGroupContainer.Tools"/>.
+  ''' </summary>
+  ''' <param name="container">Owner of <see cref="IPropertyGroupContainer.Tools"/> to "Refresh".</param>
+  ''' <remarks></remarks>
+  Sub RefreshPropertyGroupContainerTools(container As IPropertyGroupContainer)
+
+End Interface

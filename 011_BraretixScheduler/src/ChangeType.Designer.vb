@@ -1,0 +1,265 @@
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
+Partial Class ChangeType
+    Inherits System.Windows.Forms.Form
+
+    'Form overrides dispose to clean up the component list.
+    <System.Diagnostics.DebuggerNonUserCode()> _
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        Try
+            If disposing AndAlso components IsNot Nothing Then
+                components.Dispose()
+            End If
+        Finally
+            MyBase.Dispose(disposing)
+        End Try
+    End Sub
+
+    'Required by the Windows Form Designer
+    Private components As System.ComponentModel.IContainer
+
+    'NOTE: The following procedure is required by the Windows Form Designer
+    'It can be modified using the Windows Form Designer.  
+    'Do not modify it using the code editor.
+    <System.Diagnostics.DebuggerStepThrough()> _
+    Private Sub InitializeComponent()
+        Me.PanelValueType = New System.Windows.Forms.Panel()
+        Me.ComboBoxType = New System.Windows.Forms.ComboBox()
+        Me.LabelValueType = New Infragistics.Win.Misc.UltraLabel()
+        Me.GroupBoxType = New Infragistics.Win.Misc.UltraGroupBox()
+        Me.PanelPaddingAfterGroup = New System.Windows.Forms.Panel()
+        Me.PanelWarning = New System.Windows.Forms.Panel()
+        Me.LabelWarning = New System.Windows.Forms.Label()
+        Me.PanelEnums = New System.Windows.Forms.Panel()
+        Me.ButtonCreate = New System.Windows.Forms.Button()
+        Me.ButtonEdit = New System.Windows.Forms.Button()
+        Me.ComboBoxEnum = New System.Windows.Forms.ComboBox()
+        Me.LabelEnum = New Infragistics.Win.Misc.UltraLabel()
+        Me.PanelButtons = New System.Windows.Forms.Panel()
+        Me.ButtonOK = New Infragistics.Win.Misc.UltraButton()
+        Me.ButtonCancel = New Infragistics.Win.Misc.UltraButton()
+        Me.HelpProvider1 = New Braretix.Win.Forms.HelpProvider()
+        Me.PanelValueType.SuspendLayout()
+        CType(Me.GroupBoxType, System.ComponentModel.ISupportInitialize).BeginInit()
+        Me.GroupBoxType.SuspendLayout()
+        Me.PanelPaddingAfterGroup.SuspendLayout()
+        Me.PanelWarning.SuspendLayout()
+        Me.PanelEnums.SuspendLayout()
+        Me.PanelButtons.SuspendLayout()
+        Me.SuspendLayout()
+        '
+        'PanelValueType
+        '
+        Me.PanelValueType.Controls.Add(Me.ComboBoxType)
+        Me.PanelValueType.Controls.Add(Me.LabelValueType)
+        Me.PanelValueType.Dock = System.Windows.Forms.DockStyle.Top
+        Me.PanelValueType.Location = New System.Drawing.Point(6, 6)
+        Me.PanelValueType.Name = "PanelValueType"
+        Me.PanelValueType.Padding = New System.Windows.Forms.Padding(3)
+        Me.PanelValueType.Size = New System.Drawing.Size(404, 28)
+        Me.PanelValueType.TabIndex = 30
+        '
+        'ComboBoxType
+        '
+        Me.ComboBoxType.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.ComboBoxType.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
+        Me.ComboBoxType.FormattingEnabled = True
+        Me.ComboBoxType.Location = New System.Drawing.Point(61, 3)
+        Me.ComboBoxType.Name = "ComboBoxType"
+        Me.ComboBoxType.Size = New System.Drawing.Size(340, 21)
+        Me.ComboBoxType.TabIndex = 0
+        '
+        'LabelValueType
+        '
+        Me.LabelValueType.Dock = System.Windows.Forms.DockStyle.Left
+        Me.LabelValueType.Location = New System.Drawing.Point(3, 3)
+        Me.LabelValueType.Margin = New System.Windows.Forms.Padding(3, 6, 3, 3)
+        Me.LabelValueType.Name = "LabelValueType"
+        Me.LabelValueType.Padding = New System.Drawing.Size(0, 4)
+        Me.LabelValueType.Size = New System.Drawing.Size(58, 22)
+        Me.LabelValueType.TabIndex = 0
+        Me.LabelValueType.Text = "Type"
+        '
+        'GroupBoxType
+        '
+        Me.GroupBoxType.ContentPadding.Bottom = 3
+        Me.GroupBoxType.ContentPadding.Left = 3
+        Me.GroupBoxType.ContentPadding.Right = 3
+        Me.GroupBoxType.ContentPadding.Top = 6
+        Me.GroupBoxType.Controls.Add(Me.PanelPaddingAfterGroup)
+        Me.GroupBoxType.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.GroupBoxType.Location = New System.Drawing.Point(3, 3)
+        Me.GroupBoxType.Name = "GroupBoxType"
+        Me.GroupBoxType.Size = New System.Drawing.Size(428, 198)
+        Me.GroupBoxType.TabIndex = 31
+        '
+        'PanelPaddingAfterGroup
+        '
+        Me.PanelPaddingAfterGroup.Controls.Add(Me.PanelWarning)
+        Me.PanelPaddingAfterGroup.Controls.Add(Me.PanelEnums)
+        Me.PanelPaddingAfterGroup.Controls.Add(Me.PanelValueType)
+        Me.PanelPaddingAfterGroup.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.PanelPaddingAfterGroup.Location = New System.Drawing.Point(6, 9)
+        Me.PanelPaddingAfterGroup.Name = "PanelPaddingAfterGroup"
+        Me.PanelPaddingAfterGroup.Padding = New System.Windows.Forms.Padding(6)
+        Me.PanelPaddingAfterGroup.Size = New System.Drawing.Size(416, 183)
+        Me.PanelPaddingAfterGroup.TabIndex = 31
+        '
+        'PanelWarning
+        '
+        Me.PanelWarning.Controls.Add(Me.LabelWarning)
+        Me.PanelWarning.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.PanelWarning.Location = New System.Drawing.Point(6, 93)
+        Me.PanelWarning.Name = "PanelWarning"
+        Me.PanelWarning.Padding = New System.Windows.Forms.Padding(12)
+        Me.PanelWarning.Size = New System.Drawing.Size(404, 84)
+        Me.PanelWarning.TabIndex = 31
+        '
+        'LabelWarning
+        '
+        Me.LabelWarning.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.LabelWarning.Location = New System.Drawing.Point(12, 12)
+        Me.LabelWarning.Name = "LabelWarning"
+        Me.LabelWarning.Size = New System.Drawing.Size(380, 60)
+        Me.LabelWarning.TabIndex = 0
+        Me.LabelWarning.Text = "Warning: " & Global.Microsoft.VisualBasic.ChrW(13) & Global.Microsoft.VisualBasic.ChrW(10) & Global.Microsoft.VisualBasic.ChrW(13) & Global.Microsoft.VisualBasic.ChrW(10) & "To change the schedule's type, all values will b" & _
+    "e converted to the new type and the conversion may not be reversible. "
+        '
+        'PanelEnums
+        '
+        Me.PanelEnums.Controls.Add(Me.ButtonCreate)
+        Me.PanelEnums.Controls.Add(Me.ButtonEdit)
+        Me.PanelEnums.Controls.Add(Me.ComboBoxEnum)
+        Me.PanelEnums.Controls.Add(Me.LabelEnum)
+        Me.PanelEnums.Dock = System.Windows.Forms.DockStyle.Top
+        Me.PanelEnums.Location = New System.Drawing.Point(6, 34)
+        Me.PanelEnums.Name = "PanelEnums"
+        Me.PanelEnums.Padding = New System.Windows.Forms.Padding(3)
+        Me.PanelEnums.Size = New System.Drawing.Size(404, 59)
+        Me.PanelEnums.TabIndex = 32
+        '
+        'ButtonCreate
+        '
+        Me.ButtonCreate.Location = New System.Drawing.Point(244, 30)
+        Me.ButtonCreate.Name = "ButtonCreate"
+        Me.ButtonCreate.Size = New System.Drawing.Size(75, 23)
+        Me.ButtonCreate.TabIndex = 2
+        Me.ButtonCreate.Text = "Create..."
+        Me.ButtonCreate.UseVisualStyleBackColor = True
+        '
+        'ButtonEdit
+        '
+        Me.ButtonEdit.Location = New System.Drawing.Point(325, 30)
+        Me.ButtonEdit.Name = "ButtonEdit"
+        Me.ButtonEdit.Size = New System.Drawing.Size(75, 23)
+        Me.ButtonEdit.TabIndex = 1
+        Me.ButtonEdit.Text = "Edit..."
+        Me.ButtonEdit.UseVisualStyleBackColor = True
+        '
+        'ComboBoxEnum
+        '
+        Me.ComboBoxEnum.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.ComboBoxEnum.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
+        Me.ComboBoxEnum.FormattingEnabled = True
+        Me.ComboBoxEnum.Location = New System.Drawing.Point(61, 3)
+        Me.ComboBoxEnum.Name = "ComboBoxEnum"
+        Me.ComboBoxEnum.Size = New System.Drawing.Size(340, 21)
+        Me.ComboBoxEnum.TabIndex = 0
+        '
+        'LabelEnum
+        '
+        Me.LabelEnum.Dock = System.Windows.Forms.DockStyle.Left
+        Me.LabelEnum.Location = New System.Drawing.Point(3, 3)
+        Me.LabelEnum.Margin = New System.Windows.Forms.Padding(3, 6, 3, 3)
+        Me.LabelEnum.Name = "LabelEnum"
+        Me.LabelEnum.Padding = New System.Drawing.Size(0, 4)
+        Me.LabelEnum.Size = New System.Drawing.Size(58, 53)
+        Me.LabelEnum.TabIndex = 0
+        Me.LabelEnum.Text = "Enum"
+        '
+        'PanelButtons
+        '
+        Me.PanelButtons.Controls.Add(Me.ButtonOK)
+        Me.PanelButtons.Controls.Add(Me.ButtonCancel)
+        Me.PanelButtons.Dock = System.Windows.Forms.DockStyle.Bottom
+        Me.PanelButtons.Location = New System.Drawing.Point(3, 201)
+        Me.PanelButtons.MaximumSize = New System.Drawing.Size(2000, 36)
+        Me.PanelButtons.MinimumSize = New System.Drawing.Size(0, 36)
+        Me.PanelButtons.Name = "PanelButtons"
+        Me.PanelButtons.Size = New System.Drawing.Size(428, 36)
+        Me.PanelButtons.TabIndex = 32
+        '
+        'ButtonOK
+        '
+        Me.ButtonOK.Anchor = CType((System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
+        Me.ButtonOK.Location = New System.Drawing.Point(268, 11)
+        Me.ButtonOK.Name = "ButtonOK"
+        Me.ButtonOK.Size = New System.Drawing.Size(75, 23)
+        Me.ButtonOK.TabIndex = 1
+        Me.ButtonOK.Text = "OK"
+        '
+        'ButtonCancel
+        '
+        Me.ButtonCancel.Anchor = CType((System.Windows.Forms.AnchorStyles.Bottom Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
+        Me.ButtonCancel.DialogResult = System.Windows.Forms.DialogResult.Cancel
+        Me.ButtonCancel.Location = New System.Drawing.Point(348, 11)
+        Me.ButtonCancel.Name = "ButtonCancel"
+        Me.ButtonCancel.Size = New System.Drawing.Size(75, 23)
+        Me.ButtonCancel.TabIndex = 2
+        Me.ButtonCancel.Text = "Cancel"
+        '
+        'HelpProvider1
+        '
+        Me.HelpProvider1.HelpNamespace = "D:\Tfs\Gfx\Dev\Software\App\Src\Braretix.Scheduler\OdmFiles\Braretix Controls\GPI Cal" & _
+    "endar-Schedule Tool.chm"
+        Me.HelpProvider1.ShowHelpOnHelpButtonClicked = True
+        '
+        'ChangeType
+        '
+        Me.AcceptButton = Me.ButtonOK
+        Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
+        Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
+        Me.CancelButton = Me.ButtonCancel
+        Me.ClientSize = New System.Drawing.Size(434, 240)
+        Me.Controls.Add(Me.GroupBoxType)
+        Me.Controls.Add(Me.PanelButtons)
+        Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedDialog
+        Me.HelpButton = True
+        Me.HelpProvider1.SetHelpKeyword(Me, "11")
+        Me.MaximizeBox = False
+        Me.MaximumSize = New System.Drawing.Size(450, 279)
+        Me.MinimizeBox = False
+        Me.MinimumSize = New System.Drawing.Size(450, 279)
+        Me.Name = "ChangeType"
+        Me.Padding = New System.Windows.Forms.Padding(3)
+        Me.ShowIcon = False
+        Me.ShowInTaskbar = False
+        Me.StartPosition = System.Windows.Forms.FormStartPosition.CenterParent
+        Me.Text = "Change Schedule Type"
+        Me.PanelValueType.ResumeLayout(False)
+        CType(Me.GroupBoxType, System.ComponentModel.ISupportInitialize).EndInit()
+        Me.GroupBoxType.ResumeLayout(False)
+        Me.PanelPaddingAfterGroup.ResumeLayout(False)
+        Me.PanelWarning.ResumeLayout(False)
+        Me.PanelEnums.ResumeLayout(False)
+        Me.PanelButtons.ResumeLayout(False)
+        Me.ResumeLayout(False)
+
+    End Sub
+    Friend WithEvents PanelValueType As System.Windows.Forms.Panel
+    Friend WithEvents ComboBoxType As System.Windows.Forms.ComboBox
+    Friend WithEvents PanelButtons As System.Windows.Forms.Panel
+    Friend WithEvents PanelPaddingAfterGroup As System.Windows.Forms.Panel
+    Friend WithEvents PanelWarning As System.Windows.Forms.Panel
+    Friend WithEvents LabelWarning As System.Windows.Forms.Label
+    Friend WithEvents PanelEnums As System.Windows.Forms.Panel
+    Friend WithEvents ComboBoxEnum As System.Windows.Forms.ComboBox
+    Friend WithEvents ButtonEdit As System.Windows.Forms.Button
+    Friend WithEvents ButtonCreate As System.Windows.Forms.Button
+    Friend WithEvents HelpProvider1 As Braretix.Win.Forms.HelpProvider
+    Friend WithEvents LabelValueType As Infragistics.Win.Misc.UltraLabel
+    Friend WithEvents GroupBoxType As Infragistics.Win.Misc.UltraGroupBox
+    Friend WithEvents ButtonOK As Infragistics.Win.Misc.UltraButton
+    Friend WithEvents ButtonCancel As Infragistics.Win.Misc.UltraButton
+    Friend WithEvents LabelEnum As Infragistics.Win.Misc.UltraLabel
+
+End Class

@@ -1,0 +1,39 @@
+Imports Infragistics.Win.UltraWinToolbars
+Imports Braretix.Scheduler.UI.Enums.Attributes
+
+Namespace Drived
+Public Class StateButtonTool
+    Inherits Infragistics.Win.UltraWinToolbars.StateButtonTool
+    Implements ITool
+
+    ''' <summary>
+    ''' Set only from the constructor or a subclass, so callers cannot reassign it.
+    ''' </summary>
+    Private m_Info As ToolAttribute
+
+    Public Property Info As ToolAttribute Implements ITool.Info
+        Get
+            Return m_Info
+        End Get
+        Protected Set(ByVal value As ToolAttribute)
+            m_Info = value
+        End Set
+    End Property
+
+    Public Sub New(ByVal key As String, ByVal value As ToolAttribute)
+        ' Passes an empty option set key to the full constructor.
+        Me.New(key, "", value)
+    End Sub
+
+    Public Sub New(ByVal key As String, ByVal optSetKey As String, ByVal value As ToolAttribute)
+        MyBase.New(key, optSetKey)
+        Me.Info = value
+        ' Value must not be Nothing here, or reading IsSpecial throws. Special state buttons start
+        ' hidden through SharedProps.
+        If Me.Info.IsSpecial Then
+            Me.SharedProps.Visible = False
+        End If
+    End Sub
+
+End Class
+End Namespace

@@ -1,0 +1,40 @@
+Imports Microsoft.Win32
+Imports NLog
+Imports Braretix.Scheduler.Utils
+
+Namespace Tool
+Friend NotInheritable Class Registry
+
+    Protected Shared Property Logger() As Logger = LogManager.GetLogger(LoggerNameProvider.Model)
+    ''' <summary>
+    ''' The default is returned only when the key is missing or the read throws. Exceptions are
+    ''' logged, not rethrown.
+    ''' </summary>
+    Public Shared Function GetData(path As String, valuename As String, defaultvalue As String) As String
+        Dim regsk As RegistryKey = Nothing
+        Dim result As String = defaultvalue
+        Try
+            regsk = My.Computer.Registry.CurrentUser.OpenSubKey(path, False)
+            If regsk IsNot Nothing Then
+                ' An existing key without this value yields Nothing, not defaultvalue.
+                result = CType(regsk.GetValue(valuename), String)
+                regsk.Close()
+            End If
+        Catch ex As Exception
+            Logger.Error("", ex)
+        End Try
+        Return result
+    End Function
+
+    ''' <summary>
+    ''' This opens the key for writing and creates it if absent. Unlike GetData, exceptions reach
+    ''' the caller.
+    ''' </summary>
+    Public Shared Sub SetData(path As String, valuename As String, value As String)
+        Dim regsk As RegistryKey = CType(My.Computer.Registry.CurrentUser.OpenSubKey(path, True), RegistryKey)
+        If regsk Is Nothing Then regsk = CType(My.Computer.Registry.CurrentUser.CreateSubKey(path), RegistryKey)
+        regsk.SetValue(valuename, value)
+        regsk.Close()
+    End Sub
+End Class
+End Namespace

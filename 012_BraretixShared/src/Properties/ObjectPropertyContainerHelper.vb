@@ -1,0 +1,54 @@
+Namespace Properties
+
+    ''' <summary>
+    ''' Provide helper methods to handle <see cref="IObjectPropertyContainer"></see> and derived objects.
+    ''' </summary>
+    Public Class ObjectPropertyContainerHelper
+
+
+        ''' <summary>
+        ''' Creates a list of <see cref="PropertyGroup"></see> from the <see cref="IObjectPropertyContainer.Properties"></see> of a container.
+        ''' </summary>
+        ''' <param name="container">
+        ''' The container for which to build the list of PropertyGroup.
+        ''' </param>
+        ''' <returns>
+        ''' A <see cref="PropertyGroupCollection"></see> containing all the PropertyGroup built.
+        ''' </returns>
+        ''' <remarks>
+        ''' The groups are built from the <see cref="ObjectProperty"></see> that implement the <see cref="System.ComponentModel.CategoryAttribute"></see> attribute. If multpile properties share the same category, they are added to the same <see cref="PropertyGroup"></see>.
+        ''' The group without a name is placed first.
+        ''' </remarks>
+        Public Shared Function GetPropertyGroups(ByVal container As IObjectPropertyContainer) As PropertyGroupCollection
+            ' Keys are lower-cased, so categories that differ only in case share one group. That
+            ' group takes its name from the first property seen with the category.
+            Dim groupHash As New Dictionary(Of String, PropertyGroup)
+            Dim value As New PropertyGroupCollection
+
+            For Each prop As ObjectProperty In container.Properties
+                Dim category As String = String.Empty
+                Dim catAttrib As System.ComponentModel.CategoryAttribute = prop.GetAttribute(GetType(System.ComponentModel.CategoryAttribute), True)
+                If Not catAttrib Is Nothing Then
+                    category = catAttrib.Category
+                End If
+                ' Named groups appear in order of first occurrence.
+                If Not groupHash.ContainsKey(category.ToLower) Then
+                    Dim groupp As New PropertyGroup(category)
+                    groupHash.Add(category.ToLower, groupp)
+                    ' The unnamed group always goes to index 0, no matter when it is first met. It
+                    ' holds properties without a CategoryAttribute or with an empty category.
+                    ' Example: categories "Size", none and "size", in that order, give groups ""
+                    ' then "Size".
+                    If String.IsNullOrEmpty(groupp.Name) Then
+                        value.Insert(0, groupp)
+                    Else
+                        value.Add(groupp)
+                    End If
+                End If
+                groupHash(category.ToLower).Properties.Add(prop)
+            Next
+
+            Return value
+        End Function
+    End Class
+End Namespace

@@ -1,0 +1,31 @@
+#Region "Imports directives"
+
+Imports Braretix.Shared.Properties
+#End Region
+
+Namespace Properties
+
+#Region "Define and implement a property not yet configured"
+	Public Enum PropertyOperationState
+
+    ''' <summary>
+    ''' Normal is 0, so a new or unset field starts as Normal. Unavailable has no description.
+    ''' </summary>
+    Normal
+
+    Unavailable
+    ''' <summary>
+    ''' The property has been defined in the model of data but the device will require a special update 
+    ''' to activate it
+    ''' </summary>
+    ''' <remarks></remarks>
+    CurrentlyUnused
+    ''' <summary>
+    ''' The property is required and will be used uppon reset of application
+    ''' </summary>
+    ''' <remarks></remarks>
+    Meaningless
+  End Enum
+#End Region
+
+End Namespace

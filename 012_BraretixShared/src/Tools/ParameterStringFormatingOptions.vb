@@ -1,0 +1,108 @@
+Namespace Tools
+
+    ''' <summary>
+    ''' Settings that build the regular expression used to split a parameter string. Defaults: mixed
+    ''' named and value parameters, ';' between parameters, '=' between name and value, '"' as
+    ''' quote.
+    ''' </summary>
+    Public Class ParameterStringFormatingOptions
+
+#Region " Statics, Constants and Members "
+        ''' <summary>
+        ''' Format slots: {0} quotation delimiter, {1} parameter separator, {2} name/value
+        ''' separator, each already regex-escaped. Every match must end at a separator or at the end
+        ''' of input.
+        ''' </summary>
+        Private Const ValueParametersOnlyPatternFormat As String = "(?:(?:(?:\s*?){0}(?<QuotedValue>.*?){0}(?:\s*?))|(?:(?:\s*?)(?<UnquotedValue>[^\s].*?)(?:\s*?)))(?:{1}|$)"
+        Private Const NamedParametersOnlyPatternFormat As String = "(?:(?:\s*?)(?<Name>[^\s]+?)(?:\s*?){2}(?:(?:(?:\s*?){0}(?<QuotedValue>.*?){0}(?:\s*?))|(?:(?:\s*?)(?<UnquotedValue>[^\s].*?)(?:\s*?))))(?:{1}|$)"
+        ''' <summary>
+        ''' The named alternative is tried first and a name may not contain the quote, so a quoted
+        ''' value is not read as a name. With defaults, a=1;"x y";b yields Name a with value 1, then
+        ''' quoted x y, then unquoted b.
+        ''' </summary>
+        Private Const NamedAndValueParametersPatternFormat As String = "(?:(?:(?:\s*?)(?<Name>[^\s{0}]+?)(?:\s*?){2}(?:(?:(?:\s*?){0}(?<QuotedValue>.*?){0}(?:\s*?))|(?:(?:\s*?)(?<UnquotedValue>[^\s].*?)(?:\s*?))))|(?:(?:(?:\s*?){0}(?<QuotedValue>.*?){0}(?:\s*?))|(?:(?:\s*?)(?<UnquotedValue>[^\s].*?)(?:\s*?))))(?:{1}|$)"
+
+        Private _Format As ParameterStringFormat
+        Private _ParameterSeparator As Char
+        Private _NameValueSeparator As Char
+        Private _QuotationDelimiter As Char
+#End Region
+
+#Region " Constructors "
+        Public Sub New()
+            MyBase.New()
+            Me.Format = Tools.ParameterStringFormat.NamedAndValueParameters
+            Me.ParameterSeparator = ";"c
+            Me.NameValueSeparator = "="c
+            Me.QuotationDelimiter = """"c
+        End Sub
+#End Region
+
+#Region " Public Properties "
+        Public Property Format() As Tools.ParameterStringFormat
+            Get
+                Return _Format
+            End Get
+            Set(ByVal value As Tools.ParameterStringFormat)
+                _Format = value
+            End Set
+        End Property
+
+        Public Property ParameterSeparator() As Char
+            Get
+                Return _ParameterSeparator
+            End Get
+            Set(ByVal value As Char)
+                _ParameterSeparator = value
+            End Set
+        End Property
+
+        Public Property NameValueSeparator() As Char
+            Get
+                Return _NameValueSeparator
+            End Get
+            Set(ByVal value As Char)
+                _NameValueSeparator = value
+            End Set
+        End Property
+
+        Public Property QuotationDelimiter() As Char
+            Get
+                Return _QuotationDelimiter
+            End Get
+            Set(ByVal value As Char)
+                _QuotationDelimiter = value
+            End Set
+        End Property
+
+        Public ReadOnly Property ScanningPattern() As String
+            Get
+                Dim q, n, s As String
+                Dim pattern As String
+                ' Escaped because a custom delimiter such as '|' or '.' would otherwise act as a
+                ' regex operator.
+                q = System.Text.RegularExpressions.Regex.Escape(CStr(Me.QuotationDelimiter))
+                n = System.Text.RegularExpressions.Regex.Escape(CStr(Me.NameValueSeparator))
+                s = System.Text.RegularExpressions.Regex.Escape(CStr(Me.ParameterSeparator))
+                ' A Format outside the enum throws here, on each read, not when Format is set.
+                Select Case Me.Format
+                    Case Tools.ParameterStringFormat.ValueParametersOnly
+                        pattern = String.Format(ValueParametersOnlyPatternFormat, q, s)
+                        Exit Select
+                    Case Tools.ParameterStringFormat.NamedParametersOnly
+                        pattern = String.Format(NamedParametersOnlyPatternFormat, q, s, n)
+                        Exit Select
+                    Case Tools.ParameterStringFormat.NamedAndValueParameters
+                        pattern = String.Format(NamedAndValueParametersPatternFormat, q, s, n)
+                        Exit Select
+                    Case Else
+                        Throw New ArgumentException(String.Format("Unknown parameter string format of {0}", Me.Format.ToString))
+                End Select
+                Return pattern
+            End Get
+        End Property
+#End Region
+
+    End Class
+
+End Namespace

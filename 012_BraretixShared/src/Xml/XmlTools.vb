@@ -1,0 +1,269 @@
+Imports System.Xml
+Imports System.Xml.XPath
+Imports System.IO
+Imports System.Runtime.CompilerServices
+
+Imports Braretix.Shared.Logging
+Imports Braretix.Shared.Properties
+
+Namespace Xml
+
+  Public NotInheritable Class XmlTools
+
+#Region "Shared logging service provider"
+
+    ''' <summary>
+    ''' Messages go to the logger named by LoggerNameProvider.XmlTools, so that NLog rule controls
+    ''' them.
+    ''' </summary>
+    Private Shared m_Log As NLog.Logger = _
+        NLog.LogManager.GetLogger(LoggerNameProvider.XmlTools)
+
+#End Region
+
+    Private Sub New()
+
+    End Sub
+
+#Region "Methods or properties to handle attributes information in an Xml document"
+
+    ''' <summary>
+    ''' Gets the value that represents the content of the attribute in the node
+    ''' </summary>
+    ''' <param name="attributeName"></param>
+    ''' <param name="fromNode"></param>
+    ''' <returns>A String value if the attribute exists or {String.Empty}</returns>
+    ''' <remarks></remarks>
+    Public Shared Function GetAttributeValue(ByVal attributeName As String,
+                                             ByVal fromNode As XmlNode) As String
+      Return GetAttributeValue(attributeName, fromNode, String.Empty)
+    End Function
+    Public Shared Function GetAttributeValue(ByVal attributeName As String, _
+                                         ByVal fromNode As XmlNode, _
+                                             ByVal defaultValue As Object) As String
+      Dim node As XmlNode = Nothing
+
+      ' Attribute names match without regard to case, and the comparison includes any prefix. The
+      ' loop does not stop, so the last match wins. Non-element nodes have no Attributes
+      ' collection, and the loop then throws.
+      For Each attribute As XmlNode In fromNode.Attributes
+        If attribute.Name.Equals(attributeName, _
+                                  StringComparison.InvariantCultureIgnoreCase) _
+        Then node = attribute
+      Next
+      If node Is Nothing Then
+        ' Logged at Trace level only. A missing attribute is an expected case.
+        m_Log.Trace(String.Format("{0} is not found in node {1}, " _
+                                  & "Returning default value {2}",
+                                  attributeName,
+                                  fromNode.Name,
+                                  If(defaultValue Is Nothing, "Nothing", defaultValue)))
+
+        ' The default is converted to String.
+        Return CType(defaultValue, String)
+      Else : Return node.Value
+      End If
+    End Function
+
+    ''' <summary>
+    ''' Sets an attribute's value on an <see cref="XmlNode"/>
+    ''' </summary>
+    ''' <param name="attributeName">The name of the attribute to set the value</param>
+    ''' <param name="fromNode">The <see cref="XmlNode"/> on which the attribute must be set</param>
+    ''' <param name="value">The new value of the attribute</param>
+    ''' <remarks></remarks>
+    Public Shared Sub SetAttributeValue(ByVal attributeName As String, _
+                                         ByVal fromNode As XmlNode, _
+                                             ByVal value As Object)
+      Dim node As XmlNode = Nothing
+
+      ' Uses the same case-insensitive match as GetAttributeValue. An existing attribute keeps its
+      ' original casing.
+      For Each attribute As XmlNode In fromNode.Attributes
+        If attribute.Name.Equals(attributeName, _
+                                  StringComparison.InvariantCultureIgnoreCase) _
+        Then node = attribute
+      Next
+      If node Is Nothing Then
+        m_Log.Trace(String.Format("{0} is not found in node {1}", _
+                                  attributeName, _
+                                  fromNode.Name))
+        ' Adding a new attribute needs an element. Any other node type throws
+        ' InvalidCastException.
+        Dim eRef As XmlElement = CType(fromNode, XmlElement)
+        ' The attribute is created with no namespace and an empty value, then assigned.
+        Dim attRef As XmlAttribute = _
+            eRef.SetAttributeNode(attributeName, String.Empty)
+        attRef.Value = value
+      Else : node.Value = CType(value, String)
+      End If
+    End Sub
+#End Region
+
+#Region "Methods to handle element information in an Xml document"
+
+    Public Shared Function GetElementValue(ByVal elementName As String, _
+                                        ByVal fromNode As XmlNode) As String
+
+      Return GetElementValue(elementName, fromNode, String.Empty)
+
+    End Function
+
+    Public Shared Function GetElementValue(ByVal elementName As String, _
+                                        ByVal fromNode As XmlNode, _
+                                           ByVal defaultValue As Object) As String
+
+      ' elementName is used inside an XPath expression, so it must be a valid name test. Only the
+      ' first matching child is read.
+      Dim node As XmlNode = fromNode.SelectSingleNode("child::" & elementName)
+
+      If node Is Nothing Then Return CType(defaultValue, String)
+
+      ' InnerText joins the text of all descendants.
+      Return node.InnerText
+
+    End Function
+
+    Public Shared Function CreateXmlElementFromPath(ByVal parentNode As XmlNode, _
+                                                    ByVal path As String) As XmlNode
+
+      ' Integer.MaxValue means append at the end.
+      Return CreateXmlElementFromPath(parentNode, path, Integer.MaxValue)
+
+    End Function
+    Public Shared Function CreateXmlElementFromPath(ByVal parentNode As XmlNode, _
+                                                    ByVal path As String, _
+                                                    ByVal index As Integer) As XmlNode
+
+      ' Splits on both '/' and '\'. Empty segments are dropped, so leading, trailing or doubled
+      ' separators are ignored, and an empty path returns parentNode.
+      Dim parts As String() = path.Split("\/".ToCharArray(), StringSplitOptions.RemoveEmptyEntries)
+      Dim currentNode As XmlNode = parentNode
+      Dim subNode As XmlNode
+
+      For i As Integer = 0 To parts.Length - 1
+        ' An existing child is reused, taking the first match.
+        subNode = currentNode.SelectSingleNode("child::" & parts(i))
+        If subNode Is Nothing Then
+          ' Only a missing last segment goes to the requested index. Missing intermediate segments
+          ' are appended. Example: for "A/B/C" with only A present, B is appended under A and C is
+          ' inserted under B.
+          If (i = parts.Length - 1) Then
+            subNode = InsertElement(currentNode, parts(i), index)
+          Else : subNode = AppendElement(currentNode, parts(i))
+          End If
+        End If
+        currentNode = subNode
+      Next
+
+      Return currentNode
+
+    End Function
+
+    ''' <summary>
+    ''' Creates a new Xml element with the given name and appends it to the end of the children list
+    ''' </summary>
+    ''' <param name="parentNode">The node that will receive the element</param>
+    ''' <param name="elementName">The name of the element to append</param>
+    ''' <returns>The <see cref="XmlNode"/> that represents the newly created element</returns>
+    ''' <remarks></remarks>
+    Public Shared Function AppendElement(ByVal parentNode As XmlNode, _
+                                         ByVal elementName As String) As XmlNode
+      Return InsertElement(parentNode, elementName, Integer.MaxValue)
+    End Function
+
+    ''' <summary>
+    ''' Creates a new Xml element with the given name and inserts it in the 
+    ''' children list
+    ''' </summary>
+    ''' <param name="parentNode">The node that will receive the element</param>
+    ''' <param name="elementName">The name of the element to append</param>
+    ''' <param name="index">The zero-based index where the element will be inserted.</param>
+    ''' <returns>The <see cref="XmlNode"/> that represents the newly created element</returns>
+    ''' <remarks></remarks>
+    Public Shared Function InsertElement(ByVal parentNode As XmlNode, _
+                        ByVal elementName As String, _
+                        ByVal index As Integer) As XmlNode
+
+      Dim doc As XmlDocument
+
+      ' An XmlDocument has no OwnerDocument, so it creates its own elements.
+      If (TypeOf parentNode Is XmlDocument) Then
+        doc = DirectCast(parentNode, XmlDocument)
+      Else : doc = parentNode.OwnerDocument
+      End If
+
+      ' A negative index is treated as 0.
+      If index < 0 Then index = 0
+
+      ' The index counts all child nodes, including text and comments. Any index at or past the
+      ' count appends.
+      If (index < parentNode.ChildNodes.Count) Then
+
+        Return parentNode.InsertBefore(doc.CreateElement(elementName), _
+                                       parentNode.ChildNodes(index))
+      Else : Return parentNode.AppendChild(doc.CreateElement(elementName))
+      End If
+    End Function
+
+    ''' <summary>
+    ''' Writes a value in an Xml node of element type according with Xml format where 
+    ''' writer is the XmlWriter that writes data into Xml document
+    ''' </summary>
+    ''' <param name="elementName"></param>
+    ''' <param name="writer"></param>
+    ''' <param name="value"></param>
+    ''' <remarks></remarks>
+    Public Shared Sub WriteValueAsElement(ByVal elementName As String, _
+                                          ByVal writer As XmlWriter, _
+                                          ByVal value As Object)
+      writer.WriteStartElement(elementName)
+
+      ' Nothing is written as empty content.
+      If value Is Nothing Then
+        writer.WriteValue(String.Empty)
+      Else : writer.WriteValue(value)
+      End If
+
+      writer.WriteEndElement()
+    End Sub
+
+    Public Shared Function WriteElementValueFromPath(ByVal parentNode As XmlNode, _
+                                              ByVal path As String, _
+                                              ByVal value As String) As XmlNode
+      ' Integer.MaxValue means append at the end.
+      Return WriteElementValueFromPath(parentNode, path, value, Integer.MaxValue)
+    End Function
+    Public Shared Function WriteElementValueFromPath(ByVal parentNode As XmlNode, _
+                                              ByVal path As String, _
+                                              ByVal value As String, _
+                                              ByVal index As Integer) As XmlNode
+
+      Dim node As XmlNode = CreateXmlElementFromPath(parentNode, path, index)
+
+      ' InnerText replaces all existing children of the element with a single text node.
+      node.InnerText = value
+
+      Return node
+
+    End Function
+
+#End Region
+
+#Region "Methods to access or modify the content of a node"
+
+		''' <summary>
+		''' Extracts the InnerText of a XML node and returns it to the calling application
+		''' </summary>
+		''' <param name="node"></param>
+		''' <returns></returns>
+		''' <remarks></remarks>
+		Public Shared Function GetNodeValue(ByVal node As XmlNode) As String
+			Return node.InnerText
+		End Function
+
+#End Region
+
+  End Class
+
+End Namespace

@@ -1,0 +1,13 @@
+using CommandLine;
+
+namespace Braretix.Emulator.Device.Rest
+{
+    class Options
+    {
+        [Option('a', "host", DefaultValue = "localhost", HelpText = "The host where to listen on.")]
+        public string Host { get; set; }
+
+        [Option('p', "port", DefaultValue = 7995, HelpText = "The port int value to listen on.")]
+        public int Port { get; set; }
+    }
+}

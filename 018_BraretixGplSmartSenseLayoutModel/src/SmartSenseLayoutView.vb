@@ -1,0 +1,87 @@
+Option Strict On
+Option Explicit On
+Option Infer Off
+
+Imports System.Runtime.Serialization
+Imports Braretix.Shared.Properties
+Imports Braretix.Shared.Collections
+Imports Braretix.Shared.ObjectWrite.Xml
+
+''' <summary>
+''' A container that requests its own size and margins and aligns within its parent.
+''' </summary>
+<XmlElementName("View")>
+<ObjectXmlWriter(GetType(SmartSenseLayoutViewXmlWriter))>
+Public Class SmartSenseLayoutView
+    Inherits SmartSenseLayoutContainer
+    Implements Layout.Model.ISmartSenseLayoutExtentsRequestable
+
+    Sub New(ByVal componentManager As ILayoutComponentManager, ByVal id As Integer)
+        MyBase.New(componentManager, id)
+    End Sub
+
+    Protected Sub New(ByVal info As SerializationInfo, ByVal context As StreamingContext)
+        MyBase.New(info, context)
+    End Sub
+
+#Region "Properties"
+
+    ' RequestedWidth
+    <XmlRepresentation(XmlRepresentation.Element)>
+    Public ReadOnly Property RequestedWidth As GenericProperty(Of SmartSenseLayoutExtent) Implements Layout.Model.ISmartSenseLayoutExtentsRequestable.RequestedWidth
+        Get
+            Return _RequestedWidthProp
+        End Get
+    End Property
+    Private _RequestedWidthProp As GenericProperty(Of SmartSenseLayoutExtent)
+
+    ' RequestedHeight
+    <XmlRepresentation(XmlRepresentation.Element)>
+    Public ReadOnly Property RequestedHeight As GenericProperty(Of SmartSenseLayoutExtent) Implements Layout.Model.ISmartSenseLayoutExtentsRequestable.RequestedHeight
+        Get
+            Return _RequestedHeightProp
+        End Get
+    End Property
+    Private _RequestedHeightProp As GenericProperty(Of SmartSenseLayoutExtent)
+
+    ' RequestedMargins
+    <XmlRepresentation(XmlRepresentation.Element)>
+    Public ReadOnly Property RequestedMargins As GenericProperty(Of SmartSenseLayoutMargins) Implements Layout.Model.ISmartSenseLayoutExtentsRequestable.RequestedMargins
+        Get
+            Return _RequestedMarginsProp
+        End Get
+    End Property
+    Private _RequestedMarginsProp As GenericProperty(Of SmartSenseLayoutMargins)
+
+    ' Alignment
+    <XmlRepresentation(XmlRepresentation.Element)>
+    <ValueRepresentation(ValueRepresentation.Attribute)>
+    Public ReadOnly Property Alignment As GenericProperty(Of SmartSenseLayoutComponentAlignment)
+        Get
+            Return _AlignmentProp
+        End Get
+    End Property
+    Private _AlignmentProp As GenericProperty(Of SmartSenseLayoutComponentAlignment)
+
+#End Region
+
+    ''' <summary>
+    ''' The base properties are registered first and Save runs last, after every property of
+    ''' this class.
+    ''' </summary>
+    Protected Overrides Sub InitializeProperties()
+        MyBase.InitializeProperties()
+        _RequestedWidthProp = New GenericProperty(Of SmartSenseLayoutExtent)(Me, "RequestedWidth")
+        AddProperty(_RequestedWidthProp)
+        _RequestedHeightProp = New GenericProperty(Of SmartSenseLayoutExtent)(Me, "RequestedHeight")
+        AddProperty(_RequestedHeightProp)
+        _RequestedMarginsProp = New GenericProperty(Of SmartSenseLayoutMargins)(Me, "RequestedMargins")
+        AddProperty(_RequestedMarginsProp)
+        ' A new view starts aligned TopLeft. Its width, height and margins have no default
+        ' value.
+        _AlignmentProp = New GenericProperty(Of SmartSenseLayoutComponentAlignment)(Me, "Alignment", SmartSenseLayoutComponentAlignment.TopLeft)
+        AddProperty(_AlignmentProp)
+        Save()
+    End Sub
+
+End Class

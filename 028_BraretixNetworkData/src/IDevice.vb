@@ -1,0 +1,9 @@
+Public Interface IDevice
+  Inherits INetworkObject
+
+  ''' <summary>
+  ''' Each implementation sets the compatibility rule; only the signature is fixed here.
+  ''' </summary>
+  Function IsCompatibleWith(ByVal device As IDevice) As Boolean
+
+End Interface

@@ -1,0 +1,23 @@
+Imports Braretix.Network.Data.Lon.Drf
+
+Namespace Lon
+
+    ''' <summary>
+    ''' Represents a property that can be a node configuration property or 
+    ''' a configuration network variable.
+    ''' </summary>
+    Public Interface IConfigurationProperty
+        Inherits ILonDataObject
+
+#Region "Methods"
+        ''' <summary>
+        ''' Refreshes the property value from the device.
+        ''' </summary>
+        ''' <param name="forceReadFromDevice">For protocol where the refresh can happen
+        ''' using unsolicited requests, setting this parameter to true will force
+        ''' to read the value from the device.
+        ''' </param>
+        Sub Refresh(forceReadFromDevice As Boolean)
+#End Region
+    End Interface
+End Namespace

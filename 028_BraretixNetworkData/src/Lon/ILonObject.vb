@@ -1,0 +1,21 @@
+Namespace Lon
+    ''' <summary>
+    ''' The base for LON objects. It adds the programmatic name to INetworkObject.
+    ''' </summary>
+    Public Interface ILonObject
+        Inherits INetworkObject
+#Region "Properties"
+        ''' <summary>
+        ''' Gets the programmatic name.
+        ''' </summary>
+        ReadOnly Property ProgrammaticName As String
+
+#End Region
+
+#Region "Methods"
+
+#End Region
+
+
+    End Interface
+End Namespace

@@ -1,0 +1,8 @@
+''' <summary> Measurement systems in which values can be expressed. </summary>
+Public Enum MeasurementSystem
+  ''' <summary>
+  ''' Metric is 0, so it is the value of an unset field.
+  ''' </summary>
+  Metric = 0
+  US = 1
+End Enum

@@ -1,0 +1,18 @@
+Namespace Services
+    Public Interface IDatabaseDeviceInformationService
+        Inherits IDatabaseInformationService
+
+        ReadOnly Property Online() As Boolean
+
+        ReadOnly Property DeviceName() As String
+
+        ReadOnly Property ModelName() As String
+
+        ReadOnly Property ModelId() As String
+
+        ''' <summary>
+        ''' ChangeModelId is the only member here that changes data; the rest are read-only.
+        ''' </summary>
+        Sub ChangeModelId(ByVal id As String)
+    End Interface
+End Namespace

@@ -1,0 +1,24 @@
+Namespace Units
+    ''' <summary>
+    ''' Every custom unit has the Id Custom, so Unit's = operator treats any two of them as equal.
+    ''' </summary>
+    Public Class CustomUnit
+        Inherits Unit
+
+        ''' <summary>
+        ''' Define a Custom unit with a name.
+        ''' </summary>
+        Public Sub New(name As String, shortName As String)
+            MyBase.New(New UnitGroup(), name, shortName, EngineeringUnits.Custom, 1, 0, Network.Data.MeasurementSystem.Metric)
+        End Sub
+
+        '''<summary>
+        ''' Define a Custom unit with a name, measurement system, scale and offset.
+        ''' Once defined, the unit is non-modifiable.
+        ''' </summary>
+        Public Sub New(name As String, shortName As String, scale As Double, offset As Double, measurementSystem As MeasurementSystem)
+            ' CInt rounds the offset to a whole number, e.g. 2.5 becomes 2.
+            MyBase.New(New UnitGroup(), name, shortName, EngineeringUnits.Custom, scale, CInt(offset), measurementSystem)
+        End Sub
+    End Class
+End Namespace

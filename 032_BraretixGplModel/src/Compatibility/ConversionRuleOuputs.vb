@@ -1,0 +1,3 @@
+Namespace Compatibility
+
+End Namespace

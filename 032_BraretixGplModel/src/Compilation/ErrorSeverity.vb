@@ -1,0 +1,30 @@
+Namespace Compilation
+   ''' ============================================================
+   ''' <summary>
+   ''' Severity levels for compilation errors and messages
+   ''' </summary>
+   ''' ============================================================
+   Public Enum ErrorSeverity
+      ''' ----------------------------------------------------------------------
+      ''' <summary>
+      ''' An error which prevents the creation of the exectuable code
+      ''' </summary>
+      ''' ----------------------------------------------------------------------
+      Critical = 0
+
+      ''' ----------------------------------------------------------------------
+      ''' <summary>
+      ''' An error which indicates that there is a possible malfunction in the
+      ''' generated code.
+      ''' </summary>
+      ''' ----------------------------------------------------------------------
+      Warning = 1
+
+      ''' ----------------------------------------------------------------------
+      ''' <summary>
+      ''' A simple message
+      ''' </summary>
+      ''' ----------------------------------------------------------------------
+      Message = 2
+   End Enum
+End Namespace

@@ -1,0 +1,11 @@
+Namespace Configuration.Bacnet
+Public Interface IStateTextEnumerationProvider
+
+    ''' <summary>
+    ''' The List is returned as is, so callers can change the bindings through it.
+    ''' </summary>
+    ReadOnly Property StateTextEnumerationBindings As List(Of StateTextEnumerationBindingInfo)
+    ReadOnly Property ResourceManager As ResourceManager
+
+End Interface
+End Namespace

@@ -1,0 +1,15 @@
+Namespace Configuration.Common
+    Public Interface ILcdCustomizableResource
+
+        ''' <summary>
+        ''' ConfigHolder is read-only; assign a holder only through SetConfigHolder.
+        ''' </summary>
+        ReadOnly Property ConfigHolder As LcdScreenCustomizableConfigHolder
+
+        ''''<summary>
+        ''' Create new instance of LcdScreenCustomizableConfigHolder
+        ''' </summary>
+        Sub SetConfigHolder(holder As LcdScreenCustomizableConfigHolder)
+
+    End Interface
+End Namespace

@@ -1,0 +1,20 @@
+Imports System.ComponentModel
+
+Namespace Configuration.Common
+    ''' <summary>
+    ''' Implicit values 0 to 3; SupportedSmartVueInputType on the model types refers to these.
+    ''' </summary>
+    Public Enum SmartVueInputType
+        <Description("SpaceTemp")>
+        SpaceTemp
+
+        <Description("Humidity")>
+        Humidity
+
+        <Description("CO2")>
+        CO2
+
+        <Description("Motion")>
+        Motion
+    End Enum
+End Namespace

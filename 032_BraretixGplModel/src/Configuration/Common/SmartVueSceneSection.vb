@@ -1,0 +1,11 @@
+Namespace Configuration.Common
+	''' <summary>
+	''' Explicit values 0 to 3; keep them stable when adding sections.
+	''' </summary>
+	Public Enum SmartVueSceneSection
+		MainRollingScenes = 0
+		QuickEdit = 1
+		MenuScenes = 2
+		AdvancedMenuScenes = 3
+	End Enum
+End Namespace

@@ -1,0 +1,27 @@
+Namespace Configuration.Common
+	''' <summary>
+	''' Implicit values from 0 in declaration order, so append new types at the end to keep existing
+	''' numbers.
+	''' </summary>
+	Public Enum SmartVueSceneType
+		NormalScene
+		[SubMenu]
+		EditMacAddress
+		DisplaySpaceTemperature
+		DisplayRelativeHumidity
+		DisplayHardwareInfo
+		PasswordValidation
+		EditSubnetId
+		AdjustContrast
+		EditBaudRate
+		CalibrateSpaceTemp
+		ExitScene
+        EditDateTime
+		CalibrateHumidity
+		WirelessCommissioning
+		ReadOnlySubMenu
+		DisplayCO2
+		CalibrateCO2
+		AdjustMotionSensitivity
+	End Enum
+End Namespace

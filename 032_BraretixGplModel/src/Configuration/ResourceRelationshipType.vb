@@ -1,0 +1,13 @@
+Namespace Configuration
+''' <summary>
+''' Enumerates the kind of relationships a resource could have with the rest of the graph.
+''' </summary>
+Public Enum ResourceRelationshipType
+    ''' <summary>
+    ''' Values are implicit (0, 1, 2), so inserting a member renumbers every member after it.
+    ''' </summary>
+    Association
+    SingleOwnership
+    MutualOwnership
+End Enum
+End Namespace

@@ -1,0 +1,13 @@
+Namespace Configuration
+<Flags()>
+Public Enum SynchronizationParameterOption
+
+    ''' <summary>
+    ''' Options combine with Or. None means no requirement.
+    ''' </summary>
+    None = 0
+    RequiresNetworkAccess = 2 ^ 0
+    RequiresSavingProject = 2 ^ 1
+
+End Enum
+End Namespace

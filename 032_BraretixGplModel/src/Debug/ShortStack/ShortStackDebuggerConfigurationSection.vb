@@ -1,0 +1,26 @@
+Imports Braretix.Shared.Configuration
+Imports System.Configuration
+
+Namespace Debug.ShortStack
+    <ConfigurationSectionName("Debugging/ShortStack")> _
+    Public Class ShortStackDebuggerConfigurationSection
+        Inherits WritableSection
+
+        ''' <summary>
+        ''' Stored as an Integer with a default of 1 when the attribute is absent; the accessor
+        ''' exposes it as Single.
+        ''' </summary>
+        Private Shared _DebuggerTimeInterval As New ConfigurationProperty("debuggerTimeInterval", GetType(Integer), 1)
+
+        <ConfigurationProperty("debuggerTimeInterval")> _
+        Public Property DebuggerTimeInterval() As Single
+            Get
+                Return CSng(Me(_DebuggerTimeInterval))
+            End Get
+            Set(ByVal value As Single)
+                Me(_DebuggerTimeInterval) = value
+            End Set
+        End Property
+
+    End Class
+End Namespace

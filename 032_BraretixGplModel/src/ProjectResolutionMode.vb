@@ -1,0 +1,16 @@
+''' ============================================================
+''' <summary>
+''' Resolution mode provides info about resoltuion state of a given
+''' project
+''' </summary>
+''' ------------------------------------------------------------
+Public Enum ProjectResolutionMode
+   ''' <summary>
+   ''' Members take implicit values 0, 1 and 2 in declaration order.
+   ''' </summary>
+   NoResolution
+
+   ImplictResolution
+
+   ExplictResolution
+End Enum

@@ -1,0 +1,30 @@
+Namespace Shapes.Blocks
+
+        ''' <summary>
+        ''' Built-in categories run from 1 to 18; NotDefined sits at 255 and User at 1000, apart
+        ''' from that range.
+        ''' </summary>
+        Public Enum BlockCategory
+            [General] = 1
+            [Hvac] = 2
+            [Input] = 3
+            [Output] = 4
+            [Constant] = 5
+            [Variable] = 6
+            [Custom] = 7
+            [Time] = 8
+            [Comparator] = 9
+            [Logic] = 10
+            [Math] = 11
+            [VAV] = 12
+            [SnvtConversion] = 13
+            [NetworkVariableInput] = 14
+            [NetworkVariableOutput] = 15
+            [Wireless] = 16
+            [SmartSensor] = 17
+            [Generics] = 18
+            [NotDefined] = 255
+            [User] = 1000
+        End Enum
+
+End Namespace

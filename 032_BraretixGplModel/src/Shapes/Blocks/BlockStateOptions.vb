@@ -1,0 +1,18 @@
+Namespace Shapes.Blocks
+  ''' <summary>
+  ''' Describes the list of global block state options
+  ''' </summary>
+  <Flags()> Public Enum BlockStateOptions
+    None = 0
+    Links = 1
+    Formats = 2
+    Visibility = 4
+    Collapsibility = 8
+    Resource = 16
+    PageSetup = 32
+    ''' <summary>
+    ''' All = 1 + 2 + 4 + 8 + 32 = 47; Resource (16) is not included, so All does not select it.
+    ''' </summary>
+    All = (Links + Formats + Visibility + Collapsibility + PageSetup)
+  End Enum
+End Namespace

@@ -1,0 +1,81 @@
+Imports System.ComponentModel
+Imports System.Linq
+Imports System.Runtime.CompilerServices
+Imports System.Runtime.Serialization
+Imports Braretix.Gpl.Info
+Imports Braretix.Gpl.Model.Configuration
+Imports Braretix.Gpl.Model.Configuration.Basic
+Imports Braretix.Gpl.Model.Configuration.Pro
+Imports Braretix.Gpl.Model.Configuration.Pro2
+Imports Braretix.Network.Data
+Imports System
+Imports System.Xml.Linq
+Imports System.Drawing
+Imports System.Net.Sockets
+
+Namespace Shapes.Blocks
+      ' * This class represents the square root function block
+      ' * 
+      ' * Resources used by this function block:
+      ' * REG : Optimized, uses only one register for Lon-Pro configuration.
+      ' * PIN : Optimized, uses only one PIN for Lon-Pro configuration.
+    <ContextualHelp(157)>
+  <Serializable()> _
+  Public Class SquareRoot : Inherits Block
+
+    '''<summary>
+    '''Gets a unique identifier for this shape which is independent
+    '''from the shape caption. This programmatic name should be unique
+    '''for each type of shape. Shapes derived from the ShapeAliases
+    '''should return the same programmatic name for all their incarnations
+    '''since it represents their true value in the execution context.
+    ''' </summary>
+    Public Overrides ReadOnly Property ProgrammaticName() As String
+      Get
+        ' The space is part of the identity string, so keep it exactly as written.
+        Return "Square Root"
+      End Get
+    End Property
+
+
+   Protected Overrides Function InternalGetImage() As Image
+    Return GetBlockImage("SquareRoot")
+  End Function
+
+  '''<summary>
+  '''Gets the shape category for the current element
+  ''' </summary>
+  Public Overrides ReadOnly Property Category() As BlockCategory
+    Get
+      Return BlockCategory.Math
+    End Get
+    End Property
+
+  Public Sub New()
+    ' No output format is set, so the result stays numeric.
+    CreatePorts()
+  End Sub
+
+  Protected Sub New(ByVal info As SerializationInfo, ByVal context As StreamingContext)
+    MyBase.New(info, context)
+    ' Ports are rebuilt in code on both construction paths, so the single input and output always
+    ' exist after loading.
+    CreatePorts()
+  End Sub
+
+  Private Sub CreatePorts()
+    ' There is one input with no trailing number, and the block does not override
+    ' AllowInputPortPriorityAutoAssignation.
+    InputPorts.Add(New InputPort(Me, "Input", PortType.Numeric, True))
+    OutputPorts.Add(New OutputPort(Me, "Output", PortType.Numeric, True))
+  End Sub
+
+  Public Overrides Function Clone() As Shape
+    ' The public constructor recreates the ports before the properties are copied.
+    Dim x As New SquareRoot()
+    CopyShapeProperties(x)
+    Return x
+  End Function
+
+End Class
+End Namespace

@@ -1,0 +1,24 @@
+Imports System.ComponentModel
+
+Namespace Configuration.IP
+
+    ''' <summary>
+    ''' Possible address Type available for Modbus points.
+    ''' </summary>
+    Public Enum ModbusPointAddressType
+
+        ''' <summary>
+        ''' Address of point is expressed in Hexadecimal.
+        ''' </summary>
+        <Description("Hexadecimal")> Hex = 0
+        ''' <summary>
+        ''' Address of point is expressed in Decimal.
+        ''' </summary>
+        <Description("Decimal")> [Decimal] = 1
+        ''' <summary>
+        ''' Address of point is expressed in Modbus notation (Base 1).
+        ''' </summary>
+        <Description("Modbus")> Modbus = 2
+
+    End Enum
+End Namespace

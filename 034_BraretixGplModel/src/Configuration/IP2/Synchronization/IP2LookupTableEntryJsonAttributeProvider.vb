@@ -1,0 +1,102 @@
+Imports System
+Imports Braretix.Gpl.Model.Configuration.IP
+Imports Braretix.Shared.Properties
+
+Namespace Configuration.IP2.Synchronization
+    ''' <summary>
+    ''' Represents a <see cref="BacnetIPLookupTableEntry"/> attribute provider.
+    ''' </summary>
+    Public Class IP2LookupTableEntryJsonAttributeProvider
+        Inherits ComponentJsonAttributeProvider
+
+        ''' <summary>
+        ''' Initializes a new instance of <see cref="IP2LookupTableEntryJsonAttributeProvider"/> class.
+        ''' </summary>
+        Public Sub New()
+        End Sub
+
+        ''' <summary>
+        ''' Determines whether or not the provider can provide information for the given <see cref="Type"/>.
+        ''' </summary>
+        ''' <param name="objectType">The <see cref="Type"/> of the object.</param>
+        ''' <returns>True if the provider can provide information about this type of object; otherwise, false.</returns>
+        Public Overrides Function CanProvide(ByVal objectType As Type) As Boolean
+            ' Subclasses of BacnetIPLookupTableEntry are accepted too.
+            Return GetType(BacnetIPLookupTableEntry).IsAssignableFrom(objectType)
+        End Function
+
+        ''' <summary>
+        ''' Gets the attributes for the properties of the given <see cref="IObjectPropertyContainer"/>.
+        ''' </summary>
+        ''' <param name="container">The <see cref="IObjectPropertyContainer"/> for which to retrieve the property attributes.</param>
+        ''' <param name="propertyAttributes">The <see cref="DynamicAttributesDictionary(Of ObjectProperty)">attributes dictionary</see> to fill.</param>
+        Public Overrides Sub GetPropertiesAttributes(ByVal container As IObjectPropertyContainer, ByVal propertyAttributes As DynamicAttributesDictionary(Of ObjectProperty))
+            ' Runs before the entries below, so they are added after whatever the base provider
+            ' set.
+            MyBase.GetPropertiesAttributes(container, propertyAttributes)
+
+            Dim lookupTableEntry = TryCast(container, BacnetIPLookupTableEntry)
+            If lookupTableEntry Is Nothing Then Return
+
+            ' Name never appears in the JSON; an entry holds only its x and y values.
+            propertyAttributes.AddAttribute(lookupTableEntry.Name, New JsonVisibleAttribute(False))
+            ' XValue and YValue map to the short keys "x" and "y".
+            propertyAttributes.AddAttribute(lookupTableEntry.XValue, New JsonPropertyNameAttribute("x"))
+            propertyAttributes.AddAttribute(lookupTableEntry.YValue, New JsonPropertyNameAttribute("y"))
+        End Sub
+    End Class
+
+    ''' <summary>
+    ''' Represents a <see cref="BacnetIPLookupTableEntry"/> json reader.
+    ''' </summary>
+    <ObjectAttributeProvider(GetType(IP2LookupTableEntryJsonAttributeProvider))>
+    Public Class IP2LookupTableEntryJsonReader
+        Inherits ComponentJsonReader
+
+        ''' <summary>
+        ''' Gets or sets the object to read.
+        ''' </summary>
+        Public Shadows Property ObjectToRead() As BacnetIPLookupTableEntry
+            Get
+                ' DirectCast throws InvalidCastException if the base holds another type.
+                Return DirectCast(MyBase.ObjectToRead, BacnetIPLookupTableEntry)
+            End Get
+            Set(value As BacnetIPLookupTableEntry)
+                MyBase.ObjectToRead = value
+            End Set
+        End Property
+
+        ''' <summary>
+        ''' Reader and writer add no rules of their own. Which properties appear, and under what
+        ''' key, comes only from the provider named in their attribute.
+        ''' </summary>
+        Public Overrides Function CanRead(objectType As Type) As Boolean
+            Return GetType(BacnetIPLookupTableEntry).IsAssignableFrom(objectType)
+        End Function
+    End Class
+
+    ''' <summary>
+    ''' Represents a <see cref="BacnetIPLookupTableEntry"/> json writer.
+    ''' </summary>
+    <ObjectAttributeProvider(GetType(IP2LookupTableEntryJsonAttributeProvider))>
+    Public Class IP2LookupTableEntryJsonWriter
+        Inherits ComponentJsonWriter
+
+        ''' <summary>
+        ''' Gets or sets the object to write.
+        ''' </summary>
+        Public Shadows Property ObjectToWrite() As BacnetIPLookupTableEntry
+            Get
+                Return DirectCast(MyBase.ObjectToWrite, BacnetIPLookupTableEntry)
+            End Get
+            Set(value As BacnetIPLookupTableEntry)
+                MyBase.ObjectToWrite = value
+            End Set
+        End Property
+
+        Public Overrides Function CanWrite(objectType As Type) As Boolean
+            Return GetType(BacnetIPLookupTableEntry).IsAssignableFrom(objectType)
+        End Function
+    End Class
+
+End Namespace

@@ -1,0 +1,90 @@
+Imports Braretix.Shared.ObjectWrite
+
+Namespace Configuration.IP2.Synchronization
+
+    ''' <summary>
+    ''' GFX writer for multi-state values. It packages one "WriteBacnet" request.
+    ''' </summary>
+    Public Class IP2MultiStateValueResourceGfxJsonWriter
+        Inherits IP2GfxConfigurableResourceJsonWriter
+
+#Region " Properties "
+
+        ''' <summary>
+        ''' The base class holds the object. Reading this property throws if the base holds a
+        ''' different type.
+        ''' </summary>
+        Public Shadows Property ObjectToWrite As IP2BacnetMultiStateValueResource
+            Set(value As IP2BacnetMultiStateValueResource)
+                MyBase.ObjectToWrite = value
+            End Set
+            Get
+                Return CType(MyBase.ObjectToWrite, IP2BacnetMultiStateValueResource)
+            End Get
+        End Property
+
+        Public Overrides Function CanWrite(objectType As Type) As Boolean
+            Return GetType(IP2BacnetMultiStateValueResource).IsAssignableFrom(objectType)
+        End Function
+
+#End Region
+
+#Region "Packaging Requests"
+
+        Protected Overrides Function GetRequestsToPackage() As List(Of IP2ConfigurationRequest)
+            Return New List(Of IP2ConfigurationRequest) From {GetBacnetWriteRequest()}
+        End Function
+
+        Private Function GetBacnetWriteRequest() As IP2ConfigurationRequest
+            ' The writer is registered for the runtime type of ObjectToWrite, so ObjectToWrite
+            ' must be set first.
+            Return CreateConfigurationWriteRequest("WriteBacnet", Sub(resolver)
+                                                                      resolver.RegisterObjectWriter(ObjectToWrite.GetType, GetType(IP2MultiStateValueResourceBacnetJsonWriter))
+                                                                  End Sub)
+        End Function
+
+#End Region
+
+    End Class
+
+    ''' <summary>
+    ''' GFX writer for binary values. It packages one "WriteBacnet" request.
+    ''' </summary>
+    Public Class IP2BinaryValueResourceGfxJsonWriter
+        Inherits IP2GfxConfigurableResourceJsonWriter
+
+#Region " Properties "
+
+        Public Shadows Property ObjectToWrite As IP2BacnetBinaryValueResource
+            Set(value As IP2BacnetBinaryValueResource)
+                MyBase.ObjectToWrite = value
+            End Set
+            Get
+                Return CType(MyBase.ObjectToWrite, IP2BacnetBinaryValueResource)
+            End Get
+        End Property
+
+        Public Overrides Function CanWrite(objectType As Type) As Boolean
+            Return GetType(IP2BacnetBinaryValueResource).IsAssignableFrom(objectType)
+        End Function
+
+#End Region
+
+#Region "Packaging Requests"
+
+        Protected Overrides Function GetRequestsToPackage() As List(Of IP2ConfigurationRequest)
+            Return New List(Of IP2ConfigurationRequest) From {GetBacnetWriteRequest()}
+        End Function
+
+        Private Function GetBacnetWriteRequest() As IP2ConfigurationRequest
+            ' The binary value writer turns DefaultValue into "Active"/"Inactive" text.
+            Return CreateConfigurationWriteRequest("WriteBacnet", Sub(resolver)
+                                                                      resolver.RegisterObjectWriter(ObjectToWrite.GetType, GetType(IP2BinaryValueResourceBacnetJsonWriter))
+                                                                  End Sub)
+        End Function
+
+#End Region
+
+    End Class
+
+End Namespace

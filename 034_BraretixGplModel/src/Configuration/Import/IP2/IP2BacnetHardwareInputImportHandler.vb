@@ -1,0 +1,174 @@
+Imports Braretix.Gpl.Model.Platforms.IP2.DeviceTemplates
+Imports Braretix.Gpl.Model.Platforms.IP2
+Imports Braretix.Gpl.Model.Configuration.IP2
+Imports Braretix.Network.Data.Rest.Requests
+Imports Braretix.Shared.ObjectRead
+Imports Braretix.Shared.ObjectRead.Json
+
+Namespace Configuration.Import.IP2
+
+  ''' <summary>
+  ''' Imports hardware inputs of one IO module. ModuleNumber must be set before use, since it is
+  ''' sent as moduleId.
+  ''' </summary>
+  Public Class IP2BacnetHardwareInputImportHandler
+    Inherits IP2ResourceImportHandler
+
+#Region "Properties"
+
+#Region "ModuleNumber"
+
+    ''' <summary>
+    ''' This stays -1 until it is set, and -1 would then be sent as moduleId.
+    ''' </summary>
+    Public Property ModuleNumber As Integer = -1
+
+#End Region
+
+#Region "IResourceImportHandler"
+
+    Public Overrides ReadOnly Property ImportedObjectType As System.Type
+      Get
+        Return GetType(IP2BacnetHardwareInputResource)
+      End Get
+    End Property
+
+    Public Overrides ReadOnly Property ImportInfoType As System.Type
+      Get
+        Return GetType(IP2BacnetHardwareInputImportInfo)
+      End Get
+    End Property
+
+    ''' <summary>
+    ''' The same request names are used for hardware outputs. Only the component name in the read
+    ''' URI tells them apart.
+    ''' </summary>
+    Protected Overrides ReadOnly Property ListRequestName As String
+      Get
+        Return "ListHardwareIOs"
+      End Get
+    End Property
+
+    Protected Overrides ReadOnly Property ReadRequestName As String
+      Get
+        Return "ReadHardwareIO"
+      End Get
+    End Property
+
+#End Region
+
+#End Region
+
+#Region "Constructors"
+
+    Public Sub New(project As Project)
+      MyBase.New(project)
+    End Sub
+
+#End Region
+
+#Region "Methods"
+
+#Region "Protected"
+
+    ''' <summary>
+    ''' Only the list and read requests are accepted, and both get moduleId. Any other name throws
+    ''' InvalidOperationException.
+    ''' </summary>
+    Protected Overrides Function GetRequestFormatParameters(resquestName As String) As Dictionary(Of String, ComponentFormatParameter)
+      Dim requestFormatParams As Dictionary(Of String, ComponentFormatParameter) = MyBase.GetRequestFormatParameters(resquestName)
+
+      Select Case resquestName
+        Case ListRequestName, ReadRequestName
+          requestFormatParams.Add("moduleId", New ComponentFormatParameter(CStr(Me.ModuleNumber)))
+        Case Else
+          Throw New InvalidOperationException($"Unexpected request named '{resquestName}'.")
+      End Select
+
+      Return requestFormatParams
+    End Function
+
+    Protected Overrides Function IsResourceSupported(res As ResourceUsageInfo) As Boolean
+      If Not MyBase.IsResourceSupported(res) Then
+        Return False
+      End If
+
+      ' Only a hardware input on this handler's module passes.
+      Return TryCast(res, IP2BacnetHardwareInputResource)?.GetModuleNumber() = Me.ModuleNumber
+    End Function
+
+    ''' <summary>
+    ''' This is valid only for the read request. The import info's Number is sent as hardwareId,
+    ''' against the "BacnetHardwareInput" component.
+    ''' </summary>
+    Protected Overrides Function GetResourceRequestAbsoluteUri(importInfo As IResourceImportInfo, requestName As String) As String
+      If Not String.Equals(requestName, ReadRequestName) Then
+        Dim resourceName As String = ResourceManager.GetResourceDisplayName(Me.ImportedObjectType)
+        Throw New ArgumentException($"Only expecting to return resource URI from {resourceName} '{ReadRequestName}' request.", NameOf(requestName))
+      End If
+
+      Dim requestFormatParams As Dictionary(Of String, ComponentFormatParameter) = Me.GetRequestFormatParameters(requestName)
+      requestFormatParams.Add("hardwareId", New ComponentFormatParameter(CStr(DirectCast(importInfo, NumberBasedResourceImportInfo).Number)))
+      Dim request As DeviceRestRequest = DeviceRestComponent.GetComponentRequestFromName(DirectCast(Me.Project.DevicePlatform, IP2Platform), "BacnetHardwareInput", requestName)
+
+      Return DeviceRestComponent.MakeAbsoluteUri(DeviceRestComponent.FormatParameters(request.Uri, requestFormatParams))
+    End Function
+
+    ''' <summary>
+    ''' This always throws, so hardware inputs are never read into a temporary resource.
+    ''' </summary>
+    Protected Overrides Function CreateTemporaryResourceForReading(importInfo As IResourceImportInfo, resIndex As Integer) As AdvancedConfigurableResource
+      Throw New NotImplementedException($"This method should not be called. The {NameOf(IP2BacnetHardwareInputImportHandler)} should never have to rely on a temporary resource.")
+    End Function
+
+#End Region
+
+#End Region
+
+  End Class
+
+  ''' <summary>
+  ''' The Number from the base class is the hardware ID used in the read URI.
+  ''' </summary>
+  <ObjectJsonReaderAttribute(GetType(IP2BacnetHardwareInputImportInfoJsonReader))>
+  Public Class IP2BacnetHardwareInputImportInfo
+    Inherits NumberBasedResourceImportInfo
+    Implements IReadableObject
+
+#Region "Constructors"
+
+    Public Sub New(number As Integer)
+      MyBase.New(number)
+    End Sub
+
+#End Region
+
+  End Class
+
+  Public Class IP2BacnetHardwareInputImportInfoJsonReader
+    Inherits GenericJsonReflectionReader(Of IP2BacnetHardwareInputImportInfo)
+
+#Region "Properties"
+
+#Region "Base Implementation"
+
+    Private _PropertyReflectionReadInfos As List(Of IJsonProperyReflectionReadInfo) = New List(Of IJsonProperyReflectionReadInfo) From
+      {
+        New JsonProperyReflectionReadInfo(Of String)("Name", "name"),
+        New JsonProperyReflectionReadInfo(Of String)("Description", "description")
+      }
+
+    Protected Overrides ReadOnly Property PropertyReflectionReadInfos As System.Collections.Generic.List(Of IJsonProperyReflectionReadInfo)
+      Get
+        Return _PropertyReflectionReadInfos
+      End Get
+    End Property
+
+#End Region
+
+#End Region
+
+  End Class
+
+
+End Namespace

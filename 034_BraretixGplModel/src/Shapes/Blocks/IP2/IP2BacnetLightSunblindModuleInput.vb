@@ -1,0 +1,37 @@
+Namespace Shapes.Blocks.IP2
+
+  ''' <summary>
+  ''' IP2 variant of the BACnet light and sunblind module input; only the associated resource type
+  ''' differs.
+  ''' </summary>
+  <Serializable(), SinglePlatformRequirement("IP2.Bacnet"), SinglePlatformRequirement("Template:BacnetLightSunblindInput")>
+  Public Class IP2BacnetLightSunblindModuleInput
+    Inherits IP.BacnetIPLightSunblindModuleInput
+
+
+    ' ******************************************************************
+    Public Overrides ReadOnly Property ResourceType As System.Type
+      Get
+        Return (GetType(Configuration.IP2.IP2BacnetLightAndSunblindModuleInputResource))
+      End Get
+    End Property
+    ' ******************************************************************
+    Public Sub New()
+      MyBase.New()
+    End Sub
+    ' ******************************************************************
+    Protected Sub New(ByVal info As System.Runtime.Serialization.SerializationInfo, ByVal context As System.Runtime.Serialization.StreamingContext)
+      MyBase.New(info, context)
+    End Sub
+    ' ******************************************************************
+    Public Overrides Function Clone() As Shape
+      ' An IP2 instance is created so the copy keeps the IP2 resource type.
+      Dim s As New IP2BacnetLightSunblindModuleInput
+      CopyShapeProperties(s)
+
+      Return (s)
+    End Function
+
+  End Class
+
+End Namespace

@@ -1,0 +1,41 @@
+Imports System.ComponentModel
+Imports Braretix.Gpl.Model.Configuration.IP.SmartSense.Compilation
+
+
+Namespace Configuration.IP.SmartSense
+
+
+    ''' <summary>
+    ''' Defines the available SmartSense schedules modes.
+    ''' </summary>
+    ''' <remarks></remarks>
+    Public Enum SmartSenseScheduleMode
+
+        ''' <summary>
+        ''' Values start at 1, so 0 is not a member. Only this mode maps to the Setpoint compilation
+        ''' schedule type. The other four map to Occupancy, and none maps to None.
+        ''' </summary>
+        <Description("Single setpoint schedule"),
+        SupportedSmartSenseCompilationScheduleType(SmartSenseCompilationScheduleType.Setpoint)>
+        SingleSetpointSchedule = 1
+
+        <Description("Occupancy setpoints schedule"),
+        SupportedSmartSenseCompilationScheduleType(SmartSenseCompilationScheduleType.Occupancy)>
+        OccupancySetpointsSchedule = 2
+
+        <Description("Occupancy schedule"),
+        SupportedSmartSenseCompilationScheduleType(SmartSenseCompilationScheduleType.Occupancy)>
+        OccupancySchedule = 3
+
+        <Description("Occupancy cooling setpoints schedule"),
+        SupportedSmartSenseCompilationScheduleType(SmartSenseCompilationScheduleType.Occupancy)>
+        OccupancyCoolingSetpointsSchedule = 4
+
+        <Description("Occupancy heating setpoints schedule"),
+        SupportedSmartSenseCompilationScheduleType(SmartSenseCompilationScheduleType.Occupancy)>
+        OccupancyHeatingSetpointsSchedule = 5
+
+    End Enum
+
+
+End Namespace

@@ -1,0 +1,71 @@
+Namespace UIPlatforms.Bacnet
+Partial Class SmartVueSceneConfigurator
+    Inherits Win.Controls.ScalableUserControl
+
+    Friend WithEvents Label7 As System.Windows.Forms.Label
+    Friend WithEvents BooleanPropertyEditor8 As Network.Win.BooleanPropertyEditor
+    Friend WithEvents tpeSelectValueEnumText As Network.Win.TextPropertyEditor
+    Friend WithEvents epeSelectValueRegisters As Network.Win.EnumPropertyEditor
+    Friend WithEvents lblEditRealTimeSelectValueEnum As System.Windows.Forms.Label
+    Friend WithEvents bpeEditRealTimeSelectValueEnum As Network.Win.BooleanPropertyEditor
+    Friend WithEvents Label10 As System.Windows.Forms.Label
+    Friend WithEvents BooleanPropertyEditor12 As Network.Win.BooleanPropertyEditor
+    Friend WithEvents lblBlinkTextSelectValueEnum As System.Windows.Forms.Label
+    Friend WithEvents bpeBlinkTextSelectValueEnum As Network.Win.BooleanPropertyEditor
+    Friend WithEvents EnumPropertyEditor3 As Network.Win.EnumPropertyEditor
+    Friend WithEvents EnumPropertyEditor2 As Network.Win.EnumPropertyEditor
+    Friend WithEvents epeDefaultDatetimeDisplay As Network.Win.EnumPropertyEditor
+    Friend WithEvents epeTextSection As Network.Win.EnumPropertyEditor
+    Friend WithEvents epePasswordTextSection As Network.Win.EnumPropertyEditor
+    Friend WithEvents epeValueEnumTextSection As Network.Win.EnumPropertyEditor
+    Friend WithEvents epeGroupEnumTextSection As Network.Win.EnumPropertyEditor
+    Friend WithEvents NumericPropertyEditor16 As Network.Win.NumericPropertyEditor
+    Friend WithEvents npeValueRegisterWritePriority As Network.Win.NumericPropertyEditor
+    Friend WithEvents npeEnumRegisterWritePriority As Network.Win.NumericPropertyEditor
+    Friend WithEvents epeEnumRegisterBacnetObj As Network.Win.EnumPropertyEditor
+    Friend WithEvents npeDelayRegisterWritePriority As Network.Win.NumericPropertyEditor
+    Friend WithEvents epeValueRegisterBacnetObj As Network.Win.EnumPropertyEditor
+    Friend WithEvents epeUnit As Network.Win.EnumPropertyEditor
+    Friend WithEvents epeDelayRegisterBacnetObj As Network.Win.EnumPropertyEditor
+    Friend WithEvents npeValidityRegisterWritePriority As Network.Win.NumericPropertyEditor
+    Friend WithEvents epeValidityRegisterBacnetObj As Network.Win.EnumPropertyEditor
+    Friend WithEvents FlowLayoutPanel1 As Network.Win.ObjectFlowLayoutPanel
+    Friend WithEvents epeDecimals As Network.Win.EnumPropertyEditor
+    Friend WithEvents EnumPropertyEditor4 As Network.Win.EnumPropertyEditor
+    Friend WithEvents EnumPropertyEditor5 As Network.Win.EnumPropertyEditor
+    Friend WithEvents EnumPropertyEditor6 As Network.Win.EnumPropertyEditor
+    Friend WithEvents EnumPropertyEditor7 As Network.Win.EnumPropertyEditor
+    Friend WithEvents EnumPropertyEditor9 As Network.Win.EnumPropertyEditor
+    Friend WithEvents EnumPropertyEditor10 As Network.Win.EnumPropertyEditor
+    Friend WithEvents EnumPropertyEditor11 As Network.Win.EnumPropertyEditor
+    Friend WithEvents Label12 As System.Windows.Forms.Label
+    Friend WithEvents BooleanPropertyEditor3 As Network.Win.BooleanPropertyEditor
+    Friend WithEvents epeHardwareInfoConditions As Network.Win.EnumPropertyEditor
+    Friend WithEvents pnlLimits As Network.Win.ObjectPanel
+    Friend WithEvents btnConfigLimits As System.Windows.Forms.Button
+    Friend WithEvents npeStartBase As Network.Win.NumericPropertyEditor
+    Friend WithEvents tpeSceneRegisters As Network.Win.TextPropertyEditor
+    Friend WithEvents Label13 As System.Windows.Forms.Label
+    Friend WithEvents BooleanPropertyEditor5 As Network.Win.BooleanPropertyEditor
+    Friend WithEvents epeStringEnumConditions As Network.Win.EnumPropertyEditor
+    Friend WithEvents Label14 As System.Windows.Forms.Label
+    Friend WithEvents BooleanPropertyEditor6 As Network.Win.BooleanPropertyEditor
+    Friend WithEvents epeValueEnumConditions As Network.Win.EnumPropertyEditor
+    Friend WithEvents Label15 As System.Windows.Forms.Label
+    Friend WithEvents BooleanPropertyEditor10 As Network.Win.BooleanPropertyEditor
+    Friend WithEvents epeIconEnumConditions As Network.Win.EnumPropertyEditor
+    Friend WithEvents Label16 As System.Windows.Forms.Label
+    Friend WithEvents BooleanPropertyEditor14 As Network.Win.BooleanPropertyEditor
+    Friend WithEvents epeMenuSceneCondition As Network.Win.EnumPropertyEditor
+    Friend WithEvents tpeSceneLimit As Network.Win.TextPropertyEditor
+    Friend WithEvents tpeStringEnumValue As Network.Win.TextPropertyEditor
+    Friend WithEvents Label17 As System.Windows.Forms.Label
+    Friend WithEvents BooleanPropertyEditor15 As Network.Win.BooleanPropertyEditor
+    Friend WithEvents btnStringFilter As System.Windows.Forms.Button
+    Friend WithEvents tpeStringAvailability As Network.Win.TextPropertyEditor
+    Friend WithEvents btnIconFilter As System.Windows.Forms.Button
+    Friend WithEvents tpeIconAvailability As Network.Win.TextPropertyEditor
+    Friend WithEvents ObjectFlowLayoutPanel1 As Network.Win.ObjectFlowLayoutPanel
+    Friend WithEvents opnlStringValueFilter As Network.Win.ObjectPanel
+End Class
+End Namespace

@@ -1,0 +1,15 @@
+Namespace UIPlatforms
+''' <summary>
+''' Chooses which port side shows the link-to menu.
+''' </summary>
+Public Enum LinkToMenuDisplayMode
+    ''' <summary>
+    ''' Stored as 0 to 2; AlwaysDisplay covers both sides.
+    ''' </summary>
+    DisplayOnInput = 0
+    DisplayOnOutput = 1
+    AlwaysDisplay = 2
+End Enum
+
+Public Delegate Sub LinkToMenuToolClickedCallback(ByVal sender As Object, ByVal e As LinkToMenuToolClickedEventArgs)
+End Namespace

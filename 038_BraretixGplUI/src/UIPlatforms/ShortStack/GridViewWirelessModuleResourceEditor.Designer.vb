@@ -1,0 +1,5 @@
+Namespace UIPlatforms.ShortStack
+Partial Class GridViewWirelessModuleResourceEditor
+    Inherits GridViewLimitedResourceEditor
+End Class
+End Namespace

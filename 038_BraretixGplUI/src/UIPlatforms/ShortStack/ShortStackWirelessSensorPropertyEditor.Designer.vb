@@ -1,0 +1,38 @@
+Namespace UIPlatforms.ShortStack
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
+Partial Public Class ShortStackWirelessSensorPropertyEditor
+    Inherits Network.Win.PropertyEditor
+
+    'Form overrides dispose to clean up the component list.
+    <System.Diagnostics.DebuggerNonUserCode()> _
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        Try
+            If disposing AndAlso components IsNot Nothing Then
+                components.Dispose()
+            End If
+        Finally
+            MyBase.Dispose(disposing)
+        End Try
+    End Sub
+
+    'Required by the Windows Form Designer
+    Private components As System.ComponentModel.IContainer
+
+    'NOTE: The following procedure is required by the Windows Form Designer
+    'It can be modified using the Windows Form Designer.  
+    'Do not modify it using the code editor.
+    <System.Diagnostics.DebuggerStepThrough()> _
+    Private Sub InitializeComponent()
+        Me.components = New System.ComponentModel.Container()
+        Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
+    End Sub
+
+#Region "Component"
+    Private WithEvents m_UltraComboEditor As Infragistics.Win.UltraWinEditors.UltraComboEditor
+    Private WithEvents m_SensorTreeView As Infragistics.Win.UltraWinTree.UltraTree
+    Private WithEvents m_SensorDropDownButton As Infragistics.Win.UltraWinEditors.DropDownEditorButton
+#End Region
+
+End Class
+
+End Namespace

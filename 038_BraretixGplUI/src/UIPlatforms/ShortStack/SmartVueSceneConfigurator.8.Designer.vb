@@ -1,0 +1,69 @@
+Namespace UIPlatforms.ShortStack
+Partial Class SmartVueSceneConfigurator
+    Inherits System.Windows.Forms.UserControl
+
+    Friend WithEvents BooleanPropertyEditor5 As Braretix.Network.Win.BooleanPropertyEditor
+    Friend WithEvents epeStringEnumConditions As Braretix.Network.Win.EnumPropertyEditor
+    Friend WithEvents Label14 As System.Windows.Forms.Label
+    Friend WithEvents BooleanPropertyEditor6 As Braretix.Network.Win.BooleanPropertyEditor
+    Friend WithEvents epeValueEnumConditions As Braretix.Network.Win.EnumPropertyEditor
+    Friend WithEvents Label15 As System.Windows.Forms.Label
+    Friend WithEvents BooleanPropertyEditor10 As Braretix.Network.Win.BooleanPropertyEditor
+    Friend WithEvents epeIconEnumConditions As Braretix.Network.Win.EnumPropertyEditor
+    Friend WithEvents Label16 As System.Windows.Forms.Label
+    Friend WithEvents BooleanPropertyEditor14 As Braretix.Network.Win.BooleanPropertyEditor
+    Friend WithEvents epeMenuSceneCondition As Braretix.Network.Win.EnumPropertyEditor
+    Friend WithEvents tpeSceneLimit As Braretix.Network.Win.TextPropertyEditor
+    Friend WithEvents tpeStringEnumValue As Braretix.Network.Win.TextPropertyEditor
+    Friend WithEvents Label17 As System.Windows.Forms.Label
+    Friend WithEvents BooleanPropertyEditor15 As Braretix.Network.Win.BooleanPropertyEditor
+    Friend WithEvents btnStringFilter As System.Windows.Forms.Button
+    Friend WithEvents tpeStringAvailability As Braretix.Network.Win.TextPropertyEditor
+    Friend WithEvents btnIconFilter As System.Windows.Forms.Button
+    Friend WithEvents tpeIconAvailability As Braretix.Network.Win.TextPropertyEditor
+    Friend WithEvents ObjectFlowLayoutPanel1 As Braretix.Network.Win.ObjectFlowLayoutPanel
+    Friend WithEvents opnlStringValueFilter As Braretix.Network.Win.ObjectPanel
+    Friend WithEvents btnStringValueFilter As System.Windows.Forms.Button
+    Friend WithEvents EnumPropertyEditor8 As Braretix.Network.Win.EnumPropertyEditor
+    Friend WithEvents tpeValueAvailability As Braretix.Network.Win.TextPropertyEditor
+    Friend WithEvents epeUnitRegisterSelection As Braretix.Network.Win.EnumPropertyEditor
+    Friend WithEvents npeIconStartBase As Braretix.Network.Win.NumericPropertyEditor
+    Friend WithEvents epeChangeRegisterValueRegisters As Braretix.Network.Win.EnumPropertyEditor
+    Friend WithEvents Label8 As System.Windows.Forms.Label
+    Friend WithEvents BooleanPropertyEditor9 As Braretix.Network.Win.BooleanPropertyEditor
+    Friend WithEvents epeChangeRegisterConditions As Braretix.Network.Win.EnumPropertyEditor
+    Friend WithEvents NumericPropertyEditor13 As Braretix.Network.Win.NumericPropertyEditor
+    Friend WithEvents dgvCompilationErrors As System.Windows.Forms.DataGridView
+    Friend WithEvents utabAllRegisters As Infragistics.Win.UltraWinTabControl.UltraTabPageControl
+    Friend WithEvents gbAllRegisters As System.Windows.Forms.GroupBox
+    Friend WithEvents dgvAllRegisters As System.Windows.Forms.DataGridView
+    Friend WithEvents Label18 As Braretix.Win.Controls.Label
+    Friend WithEvents utabAllConditions As Infragistics.Win.UltraWinTabControl.UltraTabPageControl
+    Friend WithEvents gbAllConditions As System.Windows.Forms.GroupBox
+    Friend WithEvents dgvAllConditions As System.Windows.Forms.DataGridView
+    Friend WithEvents utabAllEnumerations As Infragistics.Win.UltraWinTabControl.UltraTabPageControl
+    Friend WithEvents gbAllEnumerations As System.Windows.Forms.GroupBox
+    Friend WithEvents dgvAllEnumerations As System.Windows.Forms.DataGridView
+    Friend WithEvents MemberValue As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents MemberName As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents utabAllScenes As Infragistics.Win.UltraWinTabControl.UltraTabPageControl
+    Friend WithEvents gbAllScenes As System.Windows.Forms.GroupBox
+    Friend WithEvents dgvAllScenes As System.Windows.Forms.DataGridView
+    Friend WithEvents DataGridViewTextBoxColumn5 As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents DataGridViewTextBoxColumn7 As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents dgvIconMembers As System.Windows.Forms.DataGridView
+    Friend WithEvents DataGridViewTextBoxColumn8 As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents DataGridViewTextBoxColumn9 As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents DataGridViewTextBoxColumn3 As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents DataGridViewTextBoxColumn4 As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents Scene As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents Description As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents DataGridViewTextBoxColumn6 As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents Entries As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents Column1 As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents Index As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents DataGridViewTextBoxColumn1 As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents DataGridViewTextBoxColumn2 As System.Windows.Forms.DataGridViewTextBoxColumn
+    Friend WithEvents imglstTreeNodes As System.Windows.Forms.ImageList
+End Class
+End Namespace

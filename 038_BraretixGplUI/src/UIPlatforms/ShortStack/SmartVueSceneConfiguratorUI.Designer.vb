@@ -1,0 +1,73 @@
+Namespace UIPlatforms.ShortStack
+Partial Class SmartVueSceneConfigurator
+    Inherits System.Windows.Forms.UserControl
+
+    Friend WithEvents TextPropertyEditor3 As Braretix.Network.Win.TextPropertyEditor
+    Friend WithEvents tpeSelectGroupEnumText As Braretix.Network.Win.TextPropertyEditor
+    Friend WithEvents utabGeneralOptions As Infragistics.Win.UltraWinTabControl.UltraTabPageControl
+    Friend WithEvents ogbGeneralOptions As Braretix.Network.Win.ObjectGroupBox
+    Friend WithEvents ogbIconsSelection As Braretix.Network.Win.ObjectGroupBox
+    Friend WithEvents lblReverseCondition As System.Windows.Forms.Label
+    Friend WithEvents bpeReverse As Braretix.Network.Win.BooleanPropertyEditor
+    Friend WithEvents SmartVueIconSelection As SmartVueIconSelection
+    Friend WithEvents tpeSceneText As Braretix.Network.Win.TextPropertyEditor
+    Friend WithEvents epeConditions As Braretix.Network.Win.EnumPropertyEditor
+    Friend WithEvents epeSceneRegisters As Braretix.Network.Win.EnumPropertyEditor
+    Friend WithEvents epeEnumRegisterDefault As Braretix.Network.Win.EnumPropertyEditor
+    Friend WithEvents epeEnum As Braretix.Network.Win.EnumPropertyEditor
+    Friend WithEvents FlowLayoutPanel As Braretix.Network.Win.ObjectFlowLayoutPanel
+    Friend WithEvents epeEditedSceneRegisters As Braretix.Network.Win.EnumPropertyEditor
+    Friend WithEvents tpeSceneMenuText As Braretix.Network.Win.TextPropertyEditor
+    Friend WithEvents lblEditRealTime As System.Windows.Forms.Label
+    Friend WithEvents bpeEditRealTime As Braretix.Network.Win.BooleanPropertyEditor
+    Friend WithEvents Label4 As System.Windows.Forms.Label
+    Friend WithEvents BooleanPropertyEditor2 As Braretix.Network.Win.BooleanPropertyEditor
+    Friend WithEvents Label3 As System.Windows.Forms.Label
+    Friend WithEvents BooleanPropertyEditor1 As Braretix.Network.Win.BooleanPropertyEditor
+    Friend WithEvents epeSelectStringRegisters As Braretix.Network.Win.EnumPropertyEditor
+    Friend WithEvents NumericPropertyEditor14 As Braretix.Network.Win.NumericPropertyEditor
+    Friend WithEvents tpePasswordSceneText As Braretix.Network.Win.TextPropertyEditor
+    Friend WithEvents Label5 As System.Windows.Forms.Label
+    Friend WithEvents BooleanPropertyEditor4 As Braretix.Network.Win.BooleanPropertyEditor
+    Friend WithEvents tpeGroupEnumSceneText As Braretix.Network.Win.TextPropertyEditor
+    Friend WithEvents Label6 As System.Windows.Forms.Label
+    Friend WithEvents BooleanPropertyEditor7 As Braretix.Network.Win.BooleanPropertyEditor
+    Friend WithEvents epeSelectIconRegisters As Braretix.Network.Win.EnumPropertyEditor
+    Friend WithEvents Label7 As System.Windows.Forms.Label
+    Friend WithEvents BooleanPropertyEditor8 As Braretix.Network.Win.BooleanPropertyEditor
+    Friend WithEvents tpeSelectValueEnumText As Braretix.Network.Win.TextPropertyEditor
+    Friend WithEvents epeSelectValueRegisters As Braretix.Network.Win.EnumPropertyEditor
+    Friend WithEvents lblEditRealTimeSelectValueEnum As System.Windows.Forms.Label
+    Friend WithEvents bpeEditRealTimeSelectValueEnum As Braretix.Network.Win.BooleanPropertyEditor
+    Friend WithEvents Label10 As System.Windows.Forms.Label
+    Friend WithEvents BooleanPropertyEditor12 As Braretix.Network.Win.BooleanPropertyEditor
+    Friend WithEvents lblBlinkTextSelectValueEnum As System.Windows.Forms.Label
+    Friend WithEvents bpeBlinkTextSelectValueEnum As Braretix.Network.Win.BooleanPropertyEditor
+    Friend WithEvents EnumPropertyEditor3 As Braretix.Network.Win.EnumPropertyEditor
+    Friend WithEvents EnumPropertyEditor2 As Braretix.Network.Win.EnumPropertyEditor
+    Friend WithEvents epeDefaultDatetimeDisplay As Braretix.Network.Win.EnumPropertyEditor
+    Friend WithEvents epeTextSection As Braretix.Network.Win.EnumPropertyEditor
+    Friend WithEvents epePasswordTextSection As Braretix.Network.Win.EnumPropertyEditor
+    Friend WithEvents epeValueEnumTextSection As Braretix.Network.Win.EnumPropertyEditor
+    Friend WithEvents epeGroupEnumTextSection As Braretix.Network.Win.EnumPropertyEditor
+    Friend WithEvents NumericPropertyEditor16 As Braretix.Network.Win.NumericPropertyEditor
+    Friend WithEvents epeUnit As Braretix.Network.Win.EnumPropertyEditor
+    Friend WithEvents FlowLayoutPanel1 As Braretix.Network.Win.ObjectFlowLayoutPanel
+    Friend WithEvents epeDecimals As Braretix.Network.Win.EnumPropertyEditor
+    Friend WithEvents EnumPropertyEditor4 As Braretix.Network.Win.EnumPropertyEditor
+    Friend WithEvents EnumPropertyEditor5 As Braretix.Network.Win.EnumPropertyEditor
+    Friend WithEvents EnumPropertyEditor6 As Braretix.Network.Win.EnumPropertyEditor
+    Friend WithEvents EnumPropertyEditor7 As Braretix.Network.Win.EnumPropertyEditor
+    Friend WithEvents EnumPropertyEditor9 As Braretix.Network.Win.EnumPropertyEditor
+    Friend WithEvents EnumPropertyEditor10 As Braretix.Network.Win.EnumPropertyEditor
+    Friend WithEvents EnumPropertyEditor11 As Braretix.Network.Win.EnumPropertyEditor
+    Friend WithEvents Label12 As System.Windows.Forms.Label
+    Friend WithEvents BooleanPropertyEditor3 As Braretix.Network.Win.BooleanPropertyEditor
+    Friend WithEvents epeHardwareInfoConditions As Braretix.Network.Win.EnumPropertyEditor
+    Friend WithEvents pnlLimits As Braretix.Network.Win.ObjectPanel
+    Friend WithEvents btnConfigLimits As System.Windows.Forms.Button
+    Friend WithEvents npeStartBase As Braretix.Network.Win.NumericPropertyEditor
+    Friend WithEvents tpeSceneRegisters As Braretix.Network.Win.TextPropertyEditor
+    Friend WithEvents Label13 As System.Windows.Forms.Label
+End Class
+End Namespace
