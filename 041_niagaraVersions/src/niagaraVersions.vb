@@ -245,8 +245,7 @@ Module NiagaraVersions
         For Each niagaraFolderDirectory In Directory.GetDirectories(base)
             ' GetDirectories returns full paths. Only the last segment is kept because pathJar
             ' joins it back to the base.
-            niagaraFolder = niagaraFolderDirectory.Substring _
-            (niagaraFolderDirectory.LastIndexOf("\") + 1)
+            niagaraFolder = Path.GetFileName(niagaraFolderDirectory)
             ' Folders without baja.jar or with an unreadable manifest throw in GetJarVersion and
             ' are skipped silently.
             Try

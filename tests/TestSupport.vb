@@ -1,0 +1,42 @@
+''' <summary>Runs a program of the suite under Mono and keeps what it printed.</summary>
+Public Class ProgramRun
+    Public Property ExitCode As Integer
+    Public Property Output As String
+    Public Property ErrorOutput As String
+
+    Public Shared Function Start(exePath As String, ParamArray args As String()) As ProgramRun
+        Dim info As New ProcessStartInfo("mono", """" & exePath & """ " & String.Join(" ", args.Select(Function(a) """" & a & """")))
+        info.UseShellExecute = False
+        info.RedirectStandardOutput = True
+        info.RedirectStandardError = True
+        info.EnvironmentVariables("MONO_IOMAP") = "all"
+        Using p = Process.Start(info)
+            Dim err = p.StandardError.ReadToEndAsync()
+            Dim out = p.StandardOutput.ReadToEnd()
+            p.WaitForExit()
+            Return New ProgramRun With {.ExitCode = p.ExitCode, .Output = out, .ErrorOutput = err.Result}
+        End Using
+    End Function
+
+    ''' <summary>The path of an assembly built beside the tests.</summary>
+    Public Shared Function Beside(fileName As String) As String
+        Return Path.Combine(Path.GetDirectoryName(New Uri(GetType(ProgramRun).Assembly.CodeBase).LocalPath), fileName)
+    End Function
+End Class
+
+''' <summary>A temporary folder removed after the test.</summary>
+Public Class TempFolder
+    Implements IDisposable
+    Public ReadOnly Property Path As String = IO.Path.Combine(IO.Path.GetTempPath(), "braretix-tests-" & Guid.NewGuid().ToString("N"))
+
+    Public Sub New()
+        Directory.CreateDirectory(Path)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Try
+            Directory.Delete(Path, True)
+        Catch
+        End Try
+    End Sub
+End Class
