@@ -1,0 +1,1 @@
+// Stand-in for Owin: see README.md.
