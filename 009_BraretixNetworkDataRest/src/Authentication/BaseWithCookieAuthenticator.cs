@@ -6,7 +6,7 @@ using RestSharp;
 
 namespace Braretix.Network.Data.Rest.Authentication
 {
-   public abstract class BaseWithCookieAuthenticator : IAuthenticator, RestSharp.IAuthenticator
+   public abstract class BaseWithCookieAuthenticator : IAuthenticator, RestSharp.Authenticators.IAuthenticator
    {
       #region Abstract methods
 

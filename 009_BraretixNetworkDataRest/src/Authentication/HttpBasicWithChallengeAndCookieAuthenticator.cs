@@ -124,7 +124,7 @@ namespace Braretix.Network.Data.Rest.Authentication
       private void ChallengeAuthentication(RestClient client, IRestRequest request)
       {
          bool previousFollowRedirections = client.FollowRedirects;
-         RestSharp.IAuthenticator previousAuthenticator = client.Authenticator;
+         RestSharp.Authenticators.IAuthenticator previousAuthenticator = client.Authenticator;
          try
          {
             Log(LogLevel.Debug, "Challenging " + client.BaseUrl.GetLeftPart(UriPartial.Authority) + " for authentication...");

@@ -9,7 +9,7 @@ namespace Braretix.Network.Data.Rest.Requests
     /// A 404 is listed as supported, so a missing file can be handled as a result and not as a
     /// failure.
     /// </summary>
-    [SupportsHttpStatusCode(HttpStatusCode.NotFound)]
+    [SupportedHttpStatusCode(HttpStatusCode.NotFound)]
     [Method(Method.DELETE)]
     [ResourcePath("files/{Path}")]
     [TimeOut("{TimeOut}")]

@@ -1,3 +1,5 @@
+using System.Collections.Generic;
+using System.Net;
 using RestSharp;
 using Braretix.Network.Data.Rest.Attributes;
 
@@ -10,6 +12,9 @@ namespace Braretix.Network.Data.Rest.Requests
     [TimeOut("{TimeOut}")]
     [Method(Method.POST)]
     [ResourcePath("{ResourcePath}")]
+    [ApiVersion("{ApiVersions}")]
+    [Headers("{Headers}")]
+    [SupportedHttpStatusCodes(nameof(SupportedHttpStatusCodes))]
     public class GenericPostRequest
     {
         public string ResourcePath
@@ -24,8 +29,28 @@ namespace Braretix.Network.Data.Rest.Requests
             set;
         }
 
+        public uint[] ApiVersions
+        {
+            get;
+            set;
+        }
+
+        public Dictionary<string, string> Headers
+        {
+            get;
+            set;
+        }
+
+        public List<HttpStatusCode> SupportedHttpStatusCodes
+        {
+            get;
+            set;
+        }
+
         public GenericPostRequest()
         {
+            Headers = new Dictionary<string, string>();
+            SupportedHttpStatusCodes = new List<HttpStatusCode>();
             // A value of -1 keeps the default timeout.
             TimeOut = -1;
         }

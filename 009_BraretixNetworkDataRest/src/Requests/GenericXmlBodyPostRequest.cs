@@ -1,3 +1,5 @@
+using System.Collections.Generic;
+using System.Net;
 using RestSharp;
 using Braretix.Network.Data.Rest.Attributes;
 using Braretix.Network.Data.Rest.Enumerations;
@@ -12,6 +14,9 @@ namespace Braretix.Network.Data.Rest.Requests
     [ResourcePath("{ResourcePath}")]
     [TimeOut("{TimeOut}")]
     [Body("BodyXml", BodyType.XmlString)]
+    [ApiVersion("{ApiVersions}")]
+    [Headers("{Headers}")]
+    [SupportedHttpStatusCodes(nameof(SupportedHttpStatusCodes))]
     public class GenericXmlBodyPostRequest
     {
         public string ResourcePath
@@ -32,8 +37,28 @@ namespace Braretix.Network.Data.Rest.Requests
             set;
         }
 
+        public uint[] ApiVersions
+        {
+            get;
+            set;
+        }
+
+        public Dictionary<string, string> Headers
+        {
+            get;
+            set;
+        }
+
+        public List<HttpStatusCode> SupportedHttpStatusCodes
+        {
+            get;
+            set;
+        }
+
         public GenericXmlBodyPostRequest()
         {
+            Headers = new Dictionary<string, string>();
+            SupportedHttpStatusCodes = new List<HttpStatusCode>();
             // A value of -1 leaves the request timeout unchanged.
             TimeOut = -1;
         }

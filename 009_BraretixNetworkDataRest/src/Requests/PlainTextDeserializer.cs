@@ -1,6 +1,8 @@
 using System;
 using RestSharp;
 using RestSharp.Deserializers;
+using RestSharp.Serialization;
+using RestSharp.Serialization.Xml;
 
 
 namespace Braretix.Network.Data.Rest.Requests
@@ -8,25 +10,25 @@ namespace Braretix.Network.Data.Rest.Requests
     /// <summary>
     /// A simple deserializer to convert a text response into its object form.
     /// </summary>
-    public class PlainTextDeserializer : IDeserializer
+    public class PlainTextDeserializer : IXmlDeserializer
     {
         #region Properties.
 
-        string IDeserializer.DateFormat
+        string IXmlDeserializer.DateFormat
         {
             get { return m_DateFormat; }
             set { m_DateFormat = value; }
         }
         private string m_DateFormat;
 
-        string IDeserializer.Namespace
+        string IXmlDeserializer.Namespace
         {
             get { return m_Namespace; }
             set { m_Namespace = value; }
         }
         private string m_Namespace;
 
-        string IDeserializer.RootElement
+        string IWithRootElement.RootElement
         {
             get { return m_RootElement; }
             set { m_RootElement = value; }

@@ -8,7 +8,7 @@ namespace Braretix.Network.Data.Rest.Requests
     /// <summary>
     /// A 404 is listed as supported, so a missing file does not have to be treated as an error.
     /// </summary>
-    [SupportsHttpStatusCode(HttpStatusCode.NotFound)]
+    [SupportedHttpStatusCode(HttpStatusCode.NotFound)]
     [Method(Method.GET)]
     [ResourcePath("files/{Path}/{FileName}")]
     [TimeOut("{TimeOut}")]

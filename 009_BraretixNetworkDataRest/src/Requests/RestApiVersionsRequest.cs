@@ -14,6 +14,7 @@ namespace Braretix.Network.Data.Rest.Requests
     [Attributes.SupportedHttpStatusCode(HttpStatusCode.NotFound)]
     [Attributes.SupportedHttpStatusCode(HttpStatusCode.Forbidden)]
     [Attributes.SupportedHttpStatusCode(HttpStatusCode.Found)]
+    [Attributes.ApiVersion(new uint[0])]
     public class RestApiVersionsRequest
     {
     }

@@ -17,9 +17,14 @@ namespace Braretix.Network.Data.Rest.Requests
         /// The request's type attributes are read in order and each one configures the RestRequest;
         /// the header passed in here can be replaced by a Header attribute.
         /// </summary>
+        public static RestRequest CreateRequest(object resourceRequest)
+        {
+            return CreateRequest(null, resourceRequest);
+        }
+
         public static RestRequest CreateRequest(string authorization, object resourceRequest)
         {
-            RestRequest request = new RestRequest();
+            RestRequestWithVersions request = new RestRequestWithVersions();
 
             if (!string.IsNullOrEmpty(authorization))
             {
@@ -60,6 +65,18 @@ namespace Braretix.Network.Data.Rest.Requests
                 else if (attr is TimeOutAttribute)
                 {
                     SetTimeout((TimeOutAttribute)attr, resourceRequest, request);
+                }
+                else if (attr is ApiVersionAttribute)
+                {
+                    SetApiVersions((ApiVersionAttribute)attr, resourceRequest, request);
+                }
+                else if (attr is HeadersAttribute)
+                {
+                    AddHeaders((HeadersAttribute)attr, resourceRequest, request);
+                }
+                else if (attr is PartsAttribute)
+                {
+                    AddParts((PartsAttribute)attr, resourceRequest, request);
                 }
             }
 
@@ -174,6 +191,62 @@ namespace Braretix.Network.Data.Rest.Requests
             {
                 request.Timeout = timeout;
             }     
+        }
+
+        private static void SetApiVersions(ApiVersionAttribute attr, object resourceRequest, RestRequestWithVersions request)
+        {
+            // Static versions are written on the class; dynamic ones are read from the named
+            // property, where null leaves the request unversioned.
+            if (attr.StaticVersions != null)
+            {
+                request.ApiVersions = attr.StaticVersions;
+            }
+            else
+            {
+                request.ApiVersions = (uint[])GetPropertyValue(attr.DynamicVersionsPropertyName, resourceRequest);
+            }
+        }
+
+        private static void AddHeaders(HeadersAttribute attr, object resourceRequest, RestRequest request)
+        {
+            var headers = (IDictionary<string, string>)GetPropertyValue(attr.Headers, resourceRequest);
+            if (headers == null)
+            {
+                return;
+            }
+
+            // Each header replaces one of the same name, as a Header attribute does.
+            foreach (var header in headers)
+            {
+                Parameter existing = request.Parameters.FirstOrDefault(p => p.Name == header.Key && p.Type == ParameterType.HttpHeader);
+                if (existing != null)
+                {
+                    request.Parameters.Remove(existing);
+                }
+
+                request.AddHeader(header.Key, header.Value);
+            }
+        }
+
+        private static void AddParts(PartsAttribute attr, object resourceRequest, RestRequest request)
+        {
+            var parts = (IEnumerable<Requests.RequestPart>)GetPropertyValue(attr.Parts, resourceRequest);
+            if (parts == null)
+            {
+                return;
+            }
+
+            // Each part goes into the multipart body; text data is sent as UTF-8.
+            foreach (var part in parts)
+            {
+                byte[] data = part.Data as byte[] ?? System.Text.Encoding.UTF8.GetBytes(Convert.ToString(part.Data, CultureInfo.InvariantCulture));
+                request.AddFile(part.Name, data, part.FileName, string.IsNullOrEmpty(part.ContentType) ? null : part.ContentType);
+            }
+        }
+
+        private static object GetPropertyValue(string propertyName, object resourceRequest)
+        {
+            return resourceRequest.GetType().GetProperty(propertyName.Trim('{', '}')).GetValue(resourceRequest);
         }
 
         private static string ExpandAttributeString(string source, object request)

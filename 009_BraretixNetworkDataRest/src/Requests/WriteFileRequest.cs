@@ -11,7 +11,7 @@ namespace Braretix.Network.Data.Rest.Requests
     [Method(RestSharp.Method.POST)]
     [ResourcePath("files/{Path}")]
     [File("path", "{FileName}", "{Data}")]
-    [SupportsHttpStatusCode(HttpStatusCode.NotFound)]
+    [SupportedHttpStatusCode(HttpStatusCode.NotFound)]
     public class WriteFileRequest
     {
         public String Path { get; set; }

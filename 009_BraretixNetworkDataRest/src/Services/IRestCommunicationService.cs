@@ -14,6 +14,7 @@ namespace Braretix.Network.Data.Rest.Services
     {
         IRestResponse<T> SendRequest<T>(object resourceRequest) where T : new();
         IRestResponse<T> SendGetRequest<T>(String resourcePath) where T : new();
+        IRestResponse<T> SendGetRequest<T>(String resourcePath, uint apiVersion) where T : new();
         IRestResponse SendRequest(object resourceRequest);
 
         void NotifyConnectionStateChanged(ConnectionStateChangedEventArgs e);

@@ -16,6 +16,7 @@ namespace Braretix.Network.Data.Rest.Services
 
         private INetworkObject m_Owner;
         private string m_BaseUrl;
+        private uint[] m_RemoteApiVersions;
         private NLog.Logger m_Log;
 
         #endregion
@@ -36,6 +37,14 @@ namespace Braretix.Network.Data.Rest.Services
         public string BaseUrl
         {
             get { return m_BaseUrl; }
+        }
+
+        /// <summary>
+        /// API versions supported by this device, or null for those of the host.
+        /// </summary>
+        public uint[] RemoteApiVersions
+        {
+            get { return m_RemoteApiVersions; }
         }
 
         /// <summary>
@@ -89,6 +98,18 @@ namespace Braretix.Network.Data.Rest.Services
         }
 
         /// <summary>
+        /// Initializes a new instance of the ProxyRestCommunicationService class.
+        /// </summary>
+        /// <param name="owner">Device owner of the service instance.</param>
+        /// <param name="baseUrl">Base URL for communication with the device (ex: "v1/networkservices/").</param>
+        /// <param name="remoteApiVersions">API versions supported by the device.</param>
+        public ProxyRestCommunicationService(INetworkObject owner, string baseUrl, uint[] remoteApiVersions)
+            : this(owner, baseUrl)
+        {
+            m_RemoteApiVersions = remoteApiVersions;
+        }
+
+        /// <summary>
         /// Send a server request and convert response.
         /// </summary>
         /// <typeparam name="T">Response resource type.</typeparam>
@@ -99,7 +120,7 @@ namespace Braretix.Network.Data.Rest.Services
             RestCommunicationService communicationService = this.Owner.GetRoot().GetService<RestCommunicationService>();
             // The host's connection sends the request against this device's base URL, so several
             // proxied devices share one connection.
-            return communicationService.SendRequest<T>(resourceRequest, this.BaseUrl);
+            return communicationService.SendRequest<T>(resourceRequest, this.BaseUrl, this.RemoteApiVersions);
         }
 
         /// <summary>
@@ -117,7 +138,23 @@ namespace Braretix.Network.Data.Rest.Services
             // appended to BaseUrl as given, with no separator added.
             request.ResourcePath = BaseUrl + resourcePath;
 
-            return communicationService.SendRequest<T>(request);
+            return communicationService.SendRequest<T>(request, string.Empty, this.RemoteApiVersions);
+        }
+
+        /// <summary>
+        /// Sends a server request for the given resource path and API version and convert response.
+        /// </summary>
+        /// <typeparam name="T">Response resource type.</typeparam>
+        /// <param name="resourcePath">Request resource path (relative to the base URL).</param>
+        /// <param name="apiVersion">API version of the resource path.</param>
+        /// <returns>Server response.</returns>
+        public IRestResponse<T> SendGetRequest<T>(string resourcePath, uint apiVersion) where T : new()
+        {
+            GenericGetRequest request = new GenericGetRequest();
+            request.ResourcePath = resourcePath;
+            request.ApiVersions = new uint[] { apiVersion };
+
+            return SendRequest<T>(request);
         }
 
         /// <summary>
@@ -128,7 +165,7 @@ namespace Braretix.Network.Data.Rest.Services
         public IRestResponse SendRequest(object resourceRequest)
         {
             RestCommunicationService communicationService = this.Owner.GetRoot().GetService<RestCommunicationService>();
-            return communicationService.SendRequest(resourceRequest, this.BaseUrl);
+            return communicationService.SendRequest(resourceRequest, this.BaseUrl, this.RemoteApiVersions);
         }
 
         /// <summary>

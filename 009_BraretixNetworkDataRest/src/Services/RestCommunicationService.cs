@@ -1,4 +1,4 @@
-using Braretix.Network.Data.Attributes;
+using Braretix.Network.Data.Rest.ApiVersion;
 using Braretix.Network.Data.Rest.Attributes;
 using Braretix.Network.Data.Rest.Requests;
 using Braretix.Network.Data.Services;
@@ -86,8 +86,20 @@ namespace Braretix.Network.Data.Rest.Services
 		/// <returns>The server's response.</returns>
 		public IRestResponse<T> SendRequest<T>(object resourceRequest, string baseUrl) where T : new()
 		{
-			RestRequest request = RestRequestFactory.CreateRequest(m_Authorization, resourceRequest);
-			request.Resource = baseUrl + request.Resource.TrimEnd('/');
+			return SendRequest<T>(resourceRequest, baseUrl, null);
+		}
+
+		/// <summary>
+		/// Sends a REST request to the device.
+		/// </summary>
+		/// <typeparam name="T">The object type returned by the response.</typeparam>
+		/// <param name="resourceRequest">The request methods and parameters or the resource's instance to send.</param>
+		/// <param name="baseUrl">The base URL and resource path of the service are added to the resource URL.</param>
+		/// <param name="remoteApiVersions">The API versions of the target device, or null for those of this connection.</param>
+		/// <returns>The server's response.</returns>
+		public IRestResponse<T> SendRequest<T>(object resourceRequest, string baseUrl, uint[] remoteApiVersions) where T : new()
+		{
+			RestRequest request = CreateRequest(resourceRequest, baseUrl, remoteApiVersions);
 			IRestResponse<T> response = (IRestResponse<T>)SendRequest<T>(request);
 			ManageRequestError(resourceRequest, response);
 
@@ -104,6 +116,22 @@ namespace Braretix.Network.Data.Rest.Services
 		{
 			GenericGetRequest request = new GenericGetRequest();
 			request.ResourcePath = resourcePath;
+
+			return SendRequest<T>(request);
+		}
+
+		/// <summary>
+		/// Sends a REST request to the device.
+		/// </summary>
+		/// <typeparam name="T">The object type returned by the response.</typeparam>
+		/// <param name="resourcePath">The resource path of the service.</param>
+		/// <param name="apiVersion">The API version of the resource path.</param>
+		/// <returns>The server's response.</returns>
+		public IRestResponse<T> SendGetRequest<T>(string resourcePath, uint apiVersion) where T : new()
+		{
+			GenericGetRequest request = new GenericGetRequest();
+			request.ResourcePath = resourcePath;
+			request.ApiVersions = new uint[] { apiVersion };
 
 			return SendRequest<T>(request);
 		}
@@ -127,12 +155,37 @@ namespace Braretix.Network.Data.Rest.Services
 		/// <returns>The server's response.</returns>
 		public IRestResponse SendRequest(object resourceRequest, string baseUrl)
 		{
-			RestRequest request = RestRequestFactory.CreateRequest(m_Authorization, resourceRequest);
-			request.Resource = baseUrl + request.Resource.TrimEnd('/');
+			return SendRequest(resourceRequest, baseUrl, null);
+		}
+
+		/// <summary>
+		/// Sends a REST request to the device.
+		/// </summary>
+		/// <param name="resourceRequest">The request methods and parameters or the resource's instance to send.</param>
+		/// <param name="baseUrl">The base URL and resource path of the service.</param>
+		/// <param name="remoteApiVersions">The API versions of the target device, or null for those of this connection.</param>
+		/// <returns>The server's response.</returns>
+		public IRestResponse SendRequest(object resourceRequest, string baseUrl, uint[] remoteApiVersions)
+		{
+			RestRequest request = CreateRequest(resourceRequest, baseUrl, remoteApiVersions);
 			IRestResponse res = SendRequest<object>(request);
 			ManageRequestError(resourceRequest, res);
 
 			return res;
+		}
+
+		/// <summary>
+		/// Builds the request and puts the highest API version both sides support in front of its path
+		/// (a request without versions is a version 1 request, as this service's first API was).
+		/// </summary>
+		private RestRequest CreateRequest(object resourceRequest, string baseUrl, uint[] remoteApiVersions)
+		{
+			RestRequestWithVersions request = (RestRequestWithVersions)RestRequestFactory.CreateRequest(m_Authorization, resourceRequest);
+			request.Resource = RestApiVersionHelper.UpsertUrlApiVersion(baseUrl + request.Resource.TrimEnd('/'),
+				request.ApiVersions ?? RestApiVersionHelper.DefaultApiVersions,
+				remoteApiVersions ?? RemoteApiVersions ?? RestApiVersionHelper.DefaultApiVersions);
+
+			return request;
 		}
 
 		private IRestResponse SendRequest<T>(RestRequest request) where T : new()
@@ -176,8 +229,13 @@ namespace Braretix.Network.Data.Rest.Services
 				return;
 
 			// Retrieve authorized error codes attributes.
-			var attributes = request.GetType().GetCustomAttributes(typeof(SupportsHttpStatusCodeAttribute), true);
-			bool statusCodeSupported = attributes.OfType<SupportsHttpStatusCodeAttribute>().Any(attr => attr.StatusCode == response.StatusCode);
+			var attributes = request.GetType().GetCustomAttributes(typeof(SupportedHttpStatusCodeAttribute), true);
+			bool statusCodeSupported = attributes.OfType<SupportedHttpStatusCodeAttribute>().Any(attr => attr.StatusCode == response.StatusCode);
+			foreach (SupportedHttpStatusCodesAttribute attr in request.GetType().GetCustomAttributes(typeof(SupportedHttpStatusCodesAttribute), true))
+			{
+				var statusCodes = (IEnumerable<HttpStatusCode>)request.GetType().GetProperty(attr.SupportedHttpStatusCodes).GetValue(request);
+				statusCodeSupported |= statusCodes != null && statusCodes.Contains(response.StatusCode);
+			}
 			if (!statusCodeSupported)
 			{
 				string method = Enum.GetName(response.Request.Method.GetType(), response.Request.Method);
@@ -208,6 +266,7 @@ namespace Braretix.Network.Data.Rest.Services
 						foreach (RestResponseCookie restCookie in res.Cookies)
 							m_Client.CookieContainer.Add(m_Client.BaseUrl, new Cookie(restCookie.Name, restCookie.Value, restCookie.Path));
 					}
+					m_RemoteApiVersions = RestApiVersionHelper.GetRemotelySupportedApiVersions(this);
 					CreateServices(res);
 					return true;
 				}
@@ -263,7 +322,7 @@ namespace Braretix.Network.Data.Rest.Services
 
 		private void Open(string encodedCredentials, IPEndPoint endPoint, bool useSecureConnection)
 		{
-			m_Client.BaseUrl = new Uri(string.Format(BaseUrl,
+			m_Client.BaseUrl = new Uri(string.Format(BaseUrlFormat,
 				useSecureConnection ? SecureProtocol : StandardProtocol,
 				endPoint));
 			m_Client.CookieContainer = new CookieContainer();
@@ -399,7 +458,7 @@ namespace Braretix.Network.Data.Rest.Services
 
 		public const int StandardPort = 80;
 		public const int SecurePort = 443;
-		private const string BaseUrl = "{0}://{1}/api/rest/v1";
+		private const string BaseUrlFormat = "{0}://{1}/api/rest";
 		private const string StandardProtocol = "http";
 		private const string SecureProtocol = "https";
 
@@ -412,6 +471,7 @@ namespace Braretix.Network.Data.Rest.Services
 		private IPEndPoint m_EndPoint;
 		private bool m_UseSecureConnection;
 		private NLog.Logger m_Log;
+		private uint[] m_RemoteApiVersions;
 		#endregion
 
 		#region IRestCommunicationService Interface
@@ -424,6 +484,22 @@ namespace Braretix.Network.Data.Rest.Services
 		public bool IsOpen
 		{
 			get { return m_Open; }
+		}
+
+		/// <summary>
+		/// Gets the path put before the requests' paths: none, they are relative to the device's address.
+		/// </summary>
+		public string BaseUrl
+		{
+			get { return string.Empty; }
+		}
+
+		/// <summary>
+		/// Gets the API versions the device supports, read when the connection opens.
+		/// </summary>
+		public uint[] RemoteApiVersions
+		{
+			get { return m_RemoteApiVersions; }
 		}
 
 		public string ConnectionDisplayName
