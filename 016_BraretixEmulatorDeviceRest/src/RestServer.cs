@@ -69,7 +69,7 @@ namespace Braretix.Emulator.Device.Rest
             }
 
             Parser parser = new Parser((settings) => { settings.IgnoreUnknownArguments = true; });
-            if (!parser.ParseArguments(args, options))
+            if (!(parser.ParseArguments(() => options, args) is Parsed<Options>))
             {
                 Logger.Error("Emulator service could not be started with arguments " + fullArgsLine);
                 return null;

@@ -1,1 +1,0 @@
-// Stand-in for Owin: see README.md.
