@@ -1,0 +1,29 @@
+Imports System.Net
+Imports System.Net.Sockets
+
+''' <summary>The device emulator's REST host (016) started through its own Startup on 127.0.0.1.</summary>
+Public Class EmulatorRestHostTests
+
+    Private Shared Function FreePort() As Integer
+        Dim listener As New TcpListener(IPAddress.Loopback, 0)
+        listener.Start()
+        Dim port = DirectCast(listener.LocalEndpoint, IPEndPoint).Port
+        listener.Stop()
+        Return port
+    End Function
+
+    <Fact>
+    Public Sub RestHostAnswersApiRestWithItsVersions()
+        Dim startup = Type.GetType("Braretix.Emulator.Device.Rest.Configuration.Startup, RALNEZO.Emulator.Device.Rest", True)
+        Dim baseAddress = "http://127.0.0.1:" & FreePort()
+        Dim start = GetType(Microsoft.Owin.Hosting.WebApp).GetMethod("Start").MakeGenericMethod(startup)
+        Using host = DirectCast(start.Invoke(Nothing, New Object() {baseAddress}), IDisposable)
+            Using client As New WebClient()
+                Dim body = client.DownloadString(baseAddress & "/api/rest")
+                Assert.Equal("{""versions"":[1]}", body)
+                Assert.StartsWith("application/json", client.ResponseHeaders("Content-Type"))
+            End Using
+        End Using
+    End Sub
+
+End Class
