@@ -164,6 +164,11 @@ namespace Braretix.Emulator.Device.ControlEngine.IP
         InternalActuatorSpeed = 81,
         InternalActuatorDirection = 82,
         InternalActuatorDamperFeedback = 90,
+        /// <summary>
+        /// The damper position feedback resource's only element: same slot as
+        /// InternalActuatorDamperFeedback.
+        /// </summary>
+        Value = InternalActuatorDamperFeedback,
         InternalActuatorPriorityOverride = 91,
         InternalActuatorCommandAlarmInhibit = 219,
         InternalActuatorPositionAlarmInhibit = 218,
@@ -293,6 +298,10 @@ namespace Braretix.Emulator.Device.ControlEngine.IP
 
         GenericExtensionInput = 196,
         GenericExtensionOutput = 197,
+        /// <summary>
+        /// The generic extension output resource's element: same slot as GenericExtensionOutput.
+        /// </summary>
+        GenericExtension = GenericExtensionOutput,
 
         NotificationClassNormalUnackCount = 220,
         NotificationClassFaultAckCount = 221,

@@ -138,6 +138,11 @@ namespace Braretix.Emulator.Device.ControlEngine.MSTP
         InternalActuatorSpeed = 81,
         InternalActuatorDirection = 82,
         InternalActuatorDamperFeedback = 90,
+        /// <summary>
+        /// The damper position feedback resource's element: same slot as
+        /// InternalActuatorDamperFeedback.
+        /// </summary>
+        DpFeedbackPosition = InternalActuatorDamperFeedback,
         InternalActuatorPriorityOverride = 91,
 
         /// <summary>
