@@ -30,7 +30,7 @@ namespace Braretix.Emulator.DeviceRunner
                     settings.IgnoreUnknownArguments = true;
                 });
 
-                if (parser.ParseArguments(args, arguments))
+                if (parser.ParseArguments(() => arguments, args) is Parsed<StartupArguments>)
                 {
                     try
                     {
