@@ -28,9 +28,9 @@ namespace Braretix.Emulator.Device.Bacnet
             // The device object is created through GetObject before m_DeviceObject is set, so it
             // is also stored in m_Objects and is not added to its own ObjectList there; the next
             // lines add it by hand.
-            m_DeviceObject = (DeviceObject)GetObject(ObjectType.DEVICE, 1, true);
-            m_DeviceObject.VendorIdentifier = VendorIdentifier.BRARETIX;
-            m_DeviceObject.SystemStatus = DeviceStatus.OPERATIONAL;
+            m_DeviceObject = (DeviceObject)GetObject(ObjectType.Device, 1, true);
+            m_DeviceObject.VendorIdentifier = VendorIdentifier.BraretixControls;
+            m_DeviceObject.SystemStatus = DeviceStatus.Operational;
             m_DeviceObject.ObjectList.Add(m_DeviceObject.ObjectIdentifier);
         }
 
@@ -48,7 +48,7 @@ namespace Braretix.Emulator.Device.Bacnet
         {
             // After construction every DEVICE request returns the single device object, whatever
             // instance is asked for.
-            if (m_DeviceObject != null && identifier.ObjectType == ObjectType.DEVICE)
+            if (m_DeviceObject != null && identifier.ObjectType == ObjectType.Device)
             {
                 return m_DeviceObject;
             }
@@ -67,51 +67,51 @@ namespace Braretix.Emulator.Device.Bacnet
 
             switch (identifier.ObjectType)
             {
-                case ObjectType.ANALOG_INPUT:
+                case ObjectType.AnalogInput:
                     obj = new AnalogInput(null, identifier);
                     break;
-                case ObjectType.ANALOG_OUTPUT:
+                case ObjectType.AnalogOutput:
                     obj = new AnalogOutput(null, identifier);
                     break;
-                case ObjectType.ANALOG_VALUE:
+                case ObjectType.AnalogValue:
                     obj = new AnalogValue(null, identifier);
                     break;
-                case ObjectType.BINARY_INPUT:
+                case ObjectType.BinaryInput:
                     obj = new BinaryInput(null, identifier);
                     break;
-                case ObjectType.BINARY_OUTPUT:
+                case ObjectType.BinaryOutput:
                     obj = new BinaryOutput(null, identifier);
                     break;
-                case ObjectType.BINARY_VALUE:
+                case ObjectType.BinaryValue:
                     obj = new BinaryValue(null, identifier);
                     break;
-                case ObjectType.CALENDAR:
+                case ObjectType.Calendar:
                     obj = new Calendar(null, identifier);
                     break;
-                case ObjectType.DEVICE:
+                case ObjectType.Device:
                     obj = new DeviceObject(null, identifier);
                     break;
-                case ObjectType.LOOP:
+                case ObjectType.Loop:
                     obj = new Loop(null, identifier);
                     break;
-                case ObjectType.MULTI_STATE_INPUT:
+                case ObjectType.MultiStateInput:
                     obj = new MultiStateInput(null, identifier);
                     break;
-                case ObjectType.MULTI_STATE_OUTPUT:
+                case ObjectType.MultiStateOutput:
                     obj = new MultiStateOutput(null, identifier);
                     break;
-                case ObjectType.MULTI_STATE_VALUE:
+                case ObjectType.MultiStateValue:
                     obj = new MultiStateValue(null, identifier);
                     break;
-                case ObjectType.NOTIFICATION_CLASS:
+                case ObjectType.NotificationClass:
                     obj = new NotificationClass(null, identifier);
                     break;
-                case ObjectType.PROGRAM:
+                case ObjectType.Program:
                     // Only programs get a back-reference to this database, which they use to reach
                     // the emulator's control engine services.
                     obj = new EmulatorProgram(null, identifier, this);
                     break;
-                case ObjectType.SCHEDULE:
+                case ObjectType.Schedule:
                     obj = new Schedule(null, identifier);
                     ((Schedule)obj).WeeklySchedule = new WeekSchedule();
                     // Seven daily schedules, one per weekday, so the weekly schedule always has a
@@ -127,10 +127,10 @@ namespace Braretix.Emulator.Device.Bacnet
                         EndDate = new DateInfo()
                     };
                     break;
-                case ObjectType.TREND_LOG:
+                case ObjectType.TrendLog:
                     obj = new TrendLog(null, identifier);
                     break;
-                case ObjectType.FILE:
+                case ObjectType.File:
                     obj = new DeviceFile(null, identifier);
                     break;
             }

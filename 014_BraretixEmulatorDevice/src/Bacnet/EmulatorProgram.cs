@@ -35,37 +35,37 @@ namespace Braretix.Emulator.Device.Bacnet
             {
                 switch (ProgramChange)
                 {
-                    case ProgramRequest.HALT:
+                    case ProgramRequest.Halt:
                         m_Database.Emulator.GetService<StackBasedControlEngine>().Stop();
-                        ProgramState = ProgramState.HALTED;
+                        ProgramState = ProgramState.Halted;
                         break;
 
-                    case ProgramRequest.LOAD:
+                    case ProgramRequest.Load:
                         LoadProgram();
                         break;
 
                     // Stops the stack-based engine and then loads and starts through
                     // ControlEngine. If loading fails, ProgramState is left unchanged.
-                    case ProgramRequest.RESTART:
+                    case ProgramRequest.Restart:
                         m_Database.Emulator.GetService<StackBasedControlEngine>().Stop();
                         LoadProgram();
                         break;
 
-                    case ProgramRequest.RUN:
+                    case ProgramRequest.Run:
                         m_Database.Emulator.GetService<StackBasedControlEngine>().Start();
-                        ProgramState = ProgramState.RUNNING;
+                        ProgramState = ProgramState.Running;
                         break;
 
                     // UNLOAD only stops the engine and marks the program IDLE; nothing is unloaded
                     // here.
-                    case ProgramRequest.UNLOAD:
+                    case ProgramRequest.Unload:
                         m_Database.Emulator.GetService<StackBasedControlEngine>().Stop();
-                        ProgramState = ProgramState.IDLE;
+                        ProgramState = ProgramState.Idle;
                         break;
                 }
 
                 // Clear command
-                ProgramChange = ProgramRequest.READY;
+                ProgramChange = ProgramRequest.Ready;
             }
         }
 
@@ -92,7 +92,7 @@ namespace Braretix.Emulator.Device.Bacnet
                 m_Database.Emulator.GetService<ControlEngine.ControlEngine>().LoadProgram();
                 m_Database.Emulator.GetService<ControlEngine.ControlEngine>().Start();
 
-                ProgramState = ProgramState.RUNNING;
+                ProgramState = ProgramState.Running;
             }
             catch (Exception e)
             {

@@ -81,8 +81,8 @@ namespace Braretix.Emulator.Device.DeviceEmulators
 
             // Requesting program 1 with the flag set, then setting LOAD, queues the control
             // program to load when the engine runs.
-            EmulatorProgram program = ( EmulatorProgram ) bacnetService.GetObject( ObjectType.OBJECT_PROGRAM, 1, true );
-            program.ProgramChange = ProgramRequest.LOAD;
+            EmulatorProgram program = ( EmulatorProgram ) bacnetService.GetObject( ObjectType.Program, 1, true );
+            program.ProgramChange = ProgramRequest.Load;
         }
 
         protected virtual void OnInitializing()
@@ -92,10 +92,10 @@ namespace Braretix.Emulator.Device.DeviceEmulators
         internal override bool IsEngineReady()
         {
             BacnetDatabase bacnetService = GetService<BacnetDatabase>();
-            EmulatorProgram program = ( EmulatorProgram ) bacnetService.GetObject( ObjectType.OBJECT_PROGRAM, 1, true );
+            EmulatorProgram program = ( EmulatorProgram ) bacnetService.GetObject( ObjectType.Program, 1, true );
 
             // The engine counts as ready only while program 1 is in the RUNNING state.
-            return ( program.ProgramState == ProgramState.RUNNING );
+            return ( program.ProgramState == ProgramState.Running );
         }
     }
 }

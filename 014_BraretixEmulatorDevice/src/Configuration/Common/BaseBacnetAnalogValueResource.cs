@@ -29,7 +29,7 @@ namespace Braretix.Emulator.Device.Configuration.Common
 
         protected override TrendLogRecordType TrendLogRecordType
         {
-            get { return TrendLogRecordType.Real; }
+            get { return TrendLogRecordType.RealValue; }
         }
 
         public BaseBacnetAnalogValueResource(ResourceManager manager)

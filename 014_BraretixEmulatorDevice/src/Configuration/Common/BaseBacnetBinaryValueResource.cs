@@ -61,7 +61,7 @@ namespace Braretix.Emulator.Device.Configuration.Common
 		{
 			get
 			{
-				return (Braretix.Network.Data.Bacnet.ObjectType.BINARY_VALUE);
+				return (Braretix.Network.Data.Bacnet.ObjectType.BinaryValue);
 			}
 		}
 
@@ -73,7 +73,7 @@ namespace Braretix.Emulator.Device.Configuration.Common
 		/// <summary>
 		/// Uses the same trend record type as the multi-state object.
 		/// </summary>
-		protected override TrendLogRecordType TrendLogRecordType => TrendLogRecordType.MULTIPLE_STATE_VALUE;
+		protected override TrendLogRecordType TrendLogRecordType => TrendLogRecordType.EnumValue;
 
 		public GenericProperty<bool> PersistBinaryStats { get; private set; }
 
@@ -271,7 +271,7 @@ namespace Braretix.Emulator.Device.Configuration.Common
 		private void OnTimedEvent(Object source, ElapsedEventArgs e)
 		{
 			// When no priority array can be found the hold is not released.
-			PriorityArray priorityArrayProp = (PriorityArray)(StandardObject as StandardBacnetObject)?.Properties.GetPropertyFromIdentifier(PropertyIdentifier.PRIORITY_ARRAY)?.Value;
+			PriorityArray priorityArrayProp = (PriorityArray)(StandardObject as StandardBacnetObject)?.Properties.GetPropertyFromIdentifier(PropertyIdentifier.PriorityArray)?.Value;
 			if (priorityArrayProp != null)
 				this.SetNullOnPriority(priorityArrayProp, Convert.ToInt32(CommandPriority.Auto));
 		}

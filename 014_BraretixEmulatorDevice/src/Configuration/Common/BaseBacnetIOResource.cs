@@ -42,12 +42,12 @@ namespace Braretix.Emulator.Device.Configuration.Common
             {
                 if (SignalCategory == SignalCategoryEnum.Analog)
                 {
-                    return TrendLogRecordType.Real;
+                    return TrendLogRecordType.RealValue;
                 }
                 else if (SignalCategory == SignalCategoryEnum.Binary || SignalCategory == SignalCategoryEnum.MultiState)
                 {
                     // Binary and multistate values are both logged as enumerated records.
-                    return TrendLogRecordType.Enumerated;
+                    return TrendLogRecordType.EnumValue;
                 }
 
                 throw new InvalidOperationException();

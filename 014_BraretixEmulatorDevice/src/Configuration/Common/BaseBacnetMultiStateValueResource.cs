@@ -30,7 +30,7 @@ namespace Braretix.Emulator.Device.Configuration.Common
 		{
 			get
 			{
-				return (Braretix.Network.Data.Bacnet.ObjectType.MULTI_STATE_VALUE);
+				return (Braretix.Network.Data.Bacnet.ObjectType.MultiStateValue);
 			}
 		}
 
@@ -39,7 +39,7 @@ namespace Braretix.Emulator.Device.Configuration.Common
 			get { return (Braretix.Network.Data.Bacnet.MultiStateValue)base.StandardObject; }
 		}
 	
-		protected override TrendLogRecordType TrendLogRecordType => TrendLogRecordType.MULTIPLE_STATE_VALUE;
+		protected override TrendLogRecordType TrendLogRecordType => TrendLogRecordType.EnumValue;
 
 		public BaseBacnetMultiStateValueResource(ResourceManager manager) : base(manager)
 		{

@@ -108,7 +108,7 @@ namespace Braretix.Emulator.Device.Configuration.Common
             {
                 // Null when no standard object is attached or it lacks EVENT_DETECTION_ENABLE;
                 // either case reads as disabled rather than throwing.
-                var eventDetectionEnable = StandardObject?.Properties.GetPropertyFromIdentifier(Braretix.Network.Data.Bacnet.PropertyIdentifier.EVENT_DETECTION_ENABLE);
+                var eventDetectionEnable = StandardObject?.Properties.GetPropertyFromIdentifier(Braretix.Network.Data.Bacnet.PropertyIdentifier.EventDetectionEnable);
 
                 return eventDetectionEnable     != null &&
                        (bool)eventDetectionEnable.Value;
@@ -270,12 +270,12 @@ namespace Braretix.Emulator.Device.Configuration.Common
         {
             // PRESENT_VALUE is read live from memory on each request, not from the cached
             // ActualEffectiveValue.
-            this.ValuesFromResourceMapping[PropertyIdentifier.PRESENT_VALUE] = (int _) =>
+            this.ValuesFromResourceMapping[PropertyIdentifier.PresentValue] = (int _) =>
             {
                 return this.ReadMemoryElementValue(this.MemoryElementResourceValue);
             };
 
-            if (this.StandardObject.Properties.GetPropertyFromIdentifier(PropertyIdentifier.OUT_OF_SERVICE) is GenericBacnetProperty<bool> outOfService)
+            if (this.StandardObject.Properties.GetPropertyFromIdentifier(PropertyIdentifier.OutOfService) is GenericBacnetProperty<bool> outOfService)
             {
                 outOfService.ValueChanged += (_, __) =>
                 {

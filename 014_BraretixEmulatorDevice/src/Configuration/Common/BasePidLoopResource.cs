@@ -20,7 +20,7 @@ namespace Braretix.Emulator.Device.Configuration.Common
 
         #region Properties
 
-        public override ObjectType ObjectType => ObjectType.LOOP;
+        public override ObjectType ObjectType => ObjectType.Loop;
 
         public new Loop StandardObject => (Loop)base.StandardObject;
 
@@ -154,7 +154,7 @@ namespace Braretix.Emulator.Device.Configuration.Common
             // then kept up to date from events and reliability.
             this.StandardObject.StatusFlags = new BitString<StatusFlags>();
 
-            if (this.StandardObject.Properties.GetPropertyFromIdentifier(PropertyIdentifier.OUT_OF_SERVICE) is GenericBacnetProperty<bool> outOfService)
+            if (this.StandardObject.Properties.GetPropertyFromIdentifier(PropertyIdentifier.OutOfService) is GenericBacnetProperty<bool> outOfService)
             {
                 outOfService.ValueChanged += (_, __) =>
                 {

@@ -130,7 +130,7 @@ namespace Braretix.Emulator.Device.Configuration.IP
                 case IPMemoryElement.AnalogValue:
                     // Note that for NaN values we must write NULL, otherwise BACnet mandatory
                     // values checks will fail
-                    WriteProperty(PropertyIdentifier.PRESENT_VALUE, -1, BacnetPriority.GENERIC_NORMAL,
+                    WriteProperty(PropertyIdentifier.PresentValue, -1, BacnetPriority.GENERIC_NORMAL,
                         float.IsNaN(value) ? null : (object)value);
                     break;
                 case IPMemoryElement.AnalogValueAlarmSetpoint:

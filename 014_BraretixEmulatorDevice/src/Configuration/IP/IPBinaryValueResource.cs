@@ -138,7 +138,7 @@ namespace Braretix.Emulator.Device.Configuration.IP
 					// Only exactly 0 or 1 is written, so NaN never reaches the ternary and cannot
 					// clear priority 16, and any other value is ignored without error.
 					if (value == 0 || value == 1)
-						WriteProperty(PropertyIdentifier.PRIORITY_ARRAY, -1, 16, float.IsNaN(value) ? null : (object)(BinaryPV)value);
+						WriteProperty(PropertyIdentifier.PriorityArray, -1, 16, float.IsNaN(value) ? null : (object)(BinaryPV)value);
 
 					break;
 				case IPMemoryElement.BinaryValueAlarmValue:

@@ -110,7 +110,7 @@ namespace Braretix.Emulator.Device.Configuration.IP
 					// Writes go to priority 16; NaN clears that slot so a lower-priority or
 					// default value takes over. Fractions are truncated by the uint cast, e.g. 2.7
 					// writes state 2.
-					WriteProperty(PropertyIdentifier.PRIORITY_ARRAY, -1, 16, float.IsNaN(value) ? null : (object)(uint)value);
+					WriteProperty(PropertyIdentifier.PriorityArray, -1, 16, float.IsNaN(value) ? null : (object)(uint)value);
 					break;
 				case IPMemoryElement.MultiStateValueEventState:
 					StandardObject.EventState = (EventState)((int)value);

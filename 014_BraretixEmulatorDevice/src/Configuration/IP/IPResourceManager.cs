@@ -19,7 +19,7 @@ namespace Braretix.Emulator.Device.Configuration.IP
 			{ ObjectType.AnalogValue, typeof(IPAnalogValueResource) },
 			{ ObjectType.BinaryValue, typeof(IPBinaryValueResource) },
 			{ ObjectType.MultiStateValue, typeof(IPMultiStateValueResource) },
-			{ ObjectType.PidLoop, typeof(IPPidLoopResource) },
+			{ ObjectType.Loop, typeof(IPPidLoopResource) },
 			{ ObjectType.TrendLog, typeof(IPTrendLogResource) },
 		};
 

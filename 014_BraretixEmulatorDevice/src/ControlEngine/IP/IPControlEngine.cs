@@ -91,7 +91,7 @@ namespace Braretix.Emulator.Device.ControlEngine.IP
                     return;
                 }
 
-                resource.WriteProperty( Braretix.Network.Data.Bacnet.PropertyIdentifier.PRESENT_VALUE, -1, priority, theValue );
+                resource.WriteProperty( Braretix.Network.Data.Bacnet.PropertyIdentifier.PresentValue, -1, priority, theValue );
             }
             else
             {

@@ -155,7 +155,7 @@ namespace Braretix.Emulator.Device.ControlEngine.MSTP
                     return;
                 }
 
-                resource.WriteProperty( PropertyIdentifier.PRESENT_VALUE, -1, priority, theValue );
+                resource.WriteProperty( PropertyIdentifier.PresentValue, -1, priority, theValue );
             }
             else
             {

@@ -37,8 +37,8 @@ namespace Braretix.Emulator.Device.Rest.Bacnet
             base(emulator)
         {
             // By default, automatically send local date/time for the device
-            RegisterAutoPropertyRead(ObjectType.DEVICE, PropertyIdentifier.LOCAL_DATE, (instance) => DateInfo.FromSystemDate(DateTime.Now));
-            RegisterAutoPropertyRead(ObjectType.DEVICE, PropertyIdentifier.LOCAL_TIME, (instance) => TimeInfo.FromSystemDate(DateTime.Now));
+            RegisterAutoPropertyRead(ObjectType.Device, PropertyIdentifier.LocalDate, (instance) => DateInfo.FromSystemDate(DateTime.Now));
+            RegisterAutoPropertyRead(ObjectType.Device, PropertyIdentifier.LocalTime, (instance) => TimeInfo.FromSystemDate(DateTime.Now));
         }
 
 
@@ -136,7 +136,7 @@ namespace Braretix.Emulator.Device.Rest.Bacnet
                 }
                 var priorityArray = (PriorityArray)Emulator.GetService<BacnetDatabase>()
                     .GetObject(objectType, objectInstance, true)
-                    .Properties.GetPropertyFromIdentifier(PropertyIdentifier.PRIORITY_ARRAY)?
+                    .Properties.GetPropertyFromIdentifier(PropertyIdentifier.PriorityArray)?
                     .Value;
                 var extractedValue = AsnDecoder.Decode(property.ValueType, value);
                 if (priorityArray == null)

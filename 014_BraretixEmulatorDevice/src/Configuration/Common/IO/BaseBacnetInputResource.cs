@@ -145,7 +145,7 @@ namespace Braretix.Emulator.Device.Configuration.Common.IO
                 if (this.AsAnalogInput!=null)
                 {
                     //seetting templates
-                    AsAnalogInput.Unit = UnitsManager.GetUnit(configurationElement.Element("Units")?.Value) ?? UnitsManager.GetUnit(EngineeringUnits.No_units);
+                    AsAnalogInput.Unit = UnitsManager.GetUnit(configurationElement.Element("Units")?.Value) ?? UnitsManager.GetUnit(EngineeringUnits.NoUnits);
                     // Convert on a missing element receives null and yields false or 0, so absent
                     // limits, delays and flags become zero values rather than errors.
                     AsAnalogInput.EventDetectionEnable = Convert.ToBoolean(configurationElement.Element("EventDetectionEnable")?.Value);
@@ -459,7 +459,7 @@ namespace Braretix.Emulator.Device.Configuration.Common.IO
         /// <param name="args">The <see cref="EventhangedEventArgs"/> instance containing the event data.</param>
         private void Alarm_FaultChangedEventHandler(object sender, EventhangedEventArgs args)
         {
-            this.UpdateStatusFlag(args, StatusFlags.FAULT);
+            this.UpdateStatusFlag(args, StatusFlags.Fault);
         }
 
         public override void WriteProperty(PropertyIdentifier propertyId, int arrayIndex, int priority, object value)

@@ -109,7 +109,7 @@ namespace Braretix.Emulator.Device.Configuration.MSTP.IO
         {
             if(memoryElementType == (int)BacnetMstpMemoryElement.LightOutputForceExecute)
             {
-                WriteProperty(PropertyIdentifier.PropPresentValue, -1, priority, m_LatchedValue);
+                WriteProperty(PropertyIdentifier.PresentValue, -1, priority, m_LatchedValue);
 
                 return false;
             }

@@ -47,7 +47,7 @@ namespace Braretix.Emulator.Device.Configuration.IP.IO.VAV
           //Memory elements will attempt to synchronize the resource value with the one in device
           //so we need to write to the emulated properties, not the properties from the resource
           int index = ((this.Manager.Emulator.GetService<ControlEngine.ControlEngine>() as IBacnetControlEngine).DefaultPriorityArrayWriteIndex);
-          this.WriteProperty(PropertyIdentifier.PropPresentValue, -1, index, value);
+          this.WriteProperty(PropertyIdentifier.PresentValue, -1, index, value);
           break;
         default:
           // Only Value is writable; anything else throws.

@@ -50,7 +50,7 @@ namespace Braretix.Emulator.Device.Configuration.IP.IO.VAV
           //Memory elements will attempt to synchronize the resource value with the one in device
           //so we need to write to the emulated properties, not the properties from the resource
           int index = ((this.Manager.Emulator.GetService<ControlEngine.ControlEngine>() as IBacnetControlEngine).DefaultPriorityArrayWriteIndex);
-          this.WriteProperty(PropertyIdentifier.PropPresentValue, -1, index, value);
+          this.WriteProperty(PropertyIdentifier.PresentValue, -1, index, value);
           break;
         case IPMemoryElement.DiffPressureMaxScale:
           // Max scale is accepted and ignored so writes to it do not throw.

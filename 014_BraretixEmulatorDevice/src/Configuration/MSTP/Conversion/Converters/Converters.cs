@@ -109,13 +109,13 @@ namespace Braretix.Emulator.Device.Configuration.MSTP.Conversion.Converters
         {
             // All multi-byte fields are big-endian; the reads up to offset 62 need at least 66
             // bytes of data.
-            configuration.Add(new XElement("ProportionalConstant", BinaryConverter.ToSingle(Data, 0, Endianness.Big)));
-            configuration.Add(new XElement("IntegralConstant", BinaryConverter.ToSingle(Data, 4, Endianness.Big)));
-            configuration.Add(new XElement("DerivativeConstant", BinaryConverter.ToSingle(Data, 8, Endianness.Big)));
-            configuration.Add(new XElement("LoopDeadband", BinaryConverter.ToSingle(Data, 12, Endianness.Big)));
-            configuration.Add(new XElement("Bias", BinaryConverter.ToSingle(Data, 16, Endianness.Big)));
-            configuration.Add(new XElement("RampTime", BinaryConverter.ToUInt16(Data, 20, Endianness.Big)));
-            configuration.Add(new XElement("SaturationTime", BinaryConverter.ToUInt16(Data, 22, Endianness.Big)));
+            configuration.Add(new XElement("ProportionalConstant", BinaryConverter.ToSingle(Data, 0, Endianness.BigEndian)));
+            configuration.Add(new XElement("IntegralConstant", BinaryConverter.ToSingle(Data, 4, Endianness.BigEndian)));
+            configuration.Add(new XElement("DerivativeConstant", BinaryConverter.ToSingle(Data, 8, Endianness.BigEndian)));
+            configuration.Add(new XElement("LoopDeadband", BinaryConverter.ToSingle(Data, 12, Endianness.BigEndian)));
+            configuration.Add(new XElement("Bias", BinaryConverter.ToSingle(Data, 16, Endianness.BigEndian)));
+            configuration.Add(new XElement("RampTime", BinaryConverter.ToUInt16(Data, 20, Endianness.BigEndian)));
+            configuration.Add(new XElement("SaturationTime", BinaryConverter.ToUInt16(Data, 22, Endianness.BigEndian)));
             // Bit 0 of byte 24 selects the action, bit 1 the low saturation limit and bit 2 the
             // high one.
             configuration.Add(new XElement("Action", ((Braretix.Network.Data.Bacnet.Action)(Data[24] & 0x01)).ToString()));
@@ -125,9 +125,9 @@ namespace Braretix.Emulator.Device.Configuration.MSTP.Conversion.Converters
             configuration.Add(new XElement("ObjectName", GetCleanText(Data, 25, 32)));
             configuration.Add(new XElement("ObjectIdentifier", $"{ObjectType.Loop},{this.Index}"));
             configuration.Add(new XElement("ObjectUnits", Data[57]));
-            configuration.Add(new XElement("CovMaxSendTime", BinaryConverter.ToUInt16(Data, 58, Endianness.Big)));
-            configuration.Add(new XElement("CovMinSendTime", BinaryConverter.ToUInt16(Data, 60, Endianness.Big)));
-            configuration.Add(new XElement("CovIncrement", BinaryConverter.ToSingle(Data, 62, Endianness.Big)));
+            configuration.Add(new XElement("CovMaxSendTime", BinaryConverter.ToUInt16(Data, 58, Endianness.BigEndian)));
+            configuration.Add(new XElement("CovMinSendTime", BinaryConverter.ToUInt16(Data, 60, Endianness.BigEndian)));
+            configuration.Add(new XElement("CovIncrement", BinaryConverter.ToSingle(Data, 62, Endianness.BigEndian)));
         }
     }
 
@@ -207,9 +207,9 @@ namespace Braretix.Emulator.Device.Configuration.MSTP.Conversion.Converters
             // Layout relative to StartBacnetConfigIndex: 32-byte name, one byte skipped, then COV
             // max at +33, COV min at +35 and the COV increment float at +37.
             configuration.Add(new XElement("ObjectName", GetCleanText(Data, StartBacnetConfigIndex, 32)));
-            configuration.Add(new XElement("CovMaxSendTime", BinaryConverter.ToUInt16(Data, StartBacnetConfigIndex + 33, Endianness.Big)));
-            configuration.Add(new XElement("CovMinSendTime", BinaryConverter.ToUInt16(Data, StartBacnetConfigIndex + 35, Endianness.Big)));
-            configuration.Add(new XElement("CovIncrement", BinaryConverter.ToSingle(Data, StartBacnetConfigIndex + 37, Endianness.Big)));
+            configuration.Add(new XElement("CovMaxSendTime", BinaryConverter.ToUInt16(Data, StartBacnetConfigIndex + 33, Endianness.BigEndian)));
+            configuration.Add(new XElement("CovMinSendTime", BinaryConverter.ToUInt16(Data, StartBacnetConfigIndex + 35, Endianness.BigEndian)));
+            configuration.Add(new XElement("CovIncrement", BinaryConverter.ToSingle(Data, StartBacnetConfigIndex + 37, Endianness.BigEndian)));
             configuration.Add(new XElement("ObjectIdentifier", $"{this.BacnetObjectType},{this.BacnetObjectInstance}"));
 
             // Event settings are written only when the emulated device supports alarms.
@@ -227,7 +227,7 @@ namespace Braretix.Emulator.Device.Configuration.MSTP.Conversion.Converters
             if (Category == SignalCategoryEnum.None)
                 return;
 
-            configuration.Add(new XElement("TimeDelay", BinaryConverter.ToUInt16(Data, this.EventNotificationStartPosition, Endianness.Big)));
+            configuration.Add(new XElement("TimeDelay", BinaryConverter.ToUInt16(Data, this.EventNotificationStartPosition, Endianness.BigEndian)));
             configuration.Add(new XElement("NotificationClass", Data[this.EventNotificationStartPosition + 2]));
             // A notification class of 0xFF disables event detection; the raw 0xFF is still written
             // as NotificationClass.
@@ -246,16 +246,16 @@ namespace Braretix.Emulator.Device.Configuration.MSTP.Conversion.Converters
                     // Bit 7 is the first LimitEnable value and bit 6 the second.
                     configuration.Add(new XElement("LimitEnable", $"{(limitEnable & 0x80) != 0},{(limitEnable & 0x40) != 0}"));
 
-                    configuration.Add(new XElement("HighLimit", BinaryConverter.ToSingle(Data, this.EventNotificationStartPosition + 3, Endianness.Big)));
-                    configuration.Add(new XElement("LowLimit", BinaryConverter.ToSingle(Data, this.EventNotificationStartPosition + 7, Endianness.Big)));
-                    configuration.Add(new XElement("DeadBand", BinaryConverter.ToSingle(Data, this.EventNotificationStartPosition + 11, Endianness.Big)));
+                    configuration.Add(new XElement("HighLimit", BinaryConverter.ToSingle(Data, this.EventNotificationStartPosition + 3, Endianness.BigEndian)));
+                    configuration.Add(new XElement("LowLimit", BinaryConverter.ToSingle(Data, this.EventNotificationStartPosition + 7, Endianness.BigEndian)));
+                    configuration.Add(new XElement("DeadBand", BinaryConverter.ToSingle(Data, this.EventNotificationStartPosition + 11, Endianness.BigEndian)));
                     break;
 
                 case SignalCategoryEnum.Binary:
                     // This call's result is not used here.
                     GetInactiveActiveText();
 
-                    var alarmValue = BinaryConverter.ToSingle(Data, this.EventNotificationStartPosition + 3, Endianness.Big);
+                    var alarmValue = BinaryConverter.ToSingle(Data, this.EventNotificationStartPosition + 3, Endianness.BigEndian);
                     // The alarm value is stored as a float and truncated, so any value in (-1, 1)
                     // means alarm on Inactive.
                     bool isAlarmOnInactive = (int)alarmValue == 0;
@@ -417,7 +417,7 @@ namespace Braretix.Emulator.Device.Configuration.MSTP.Conversion.Converters
 
             // With alarms the enumeration index sits 19 bytes past the event block; without alarms
             // it is read at the event block start itself.
-            var eventEnumerationIndex = this.Emulator.DoesDeviceSupportRequirements("alarms") ? BinaryConverter.ToUInt16(Data, this.EventNotificationStartPosition + 19, Endianness.Big) : BinaryConverter.ToUInt16(Data, this.EventNotificationStartPosition, Endianness.Big);
+            var eventEnumerationIndex = this.Emulator.DoesDeviceSupportRequirements("alarms") ? BinaryConverter.ToUInt16(Data, this.EventNotificationStartPosition + 19, Endianness.BigEndian) : BinaryConverter.ToUInt16(Data, this.EventNotificationStartPosition, Endianness.BigEndian);
             configuration.Add(new XElement("StateText", this.BuildStateTextList(stateTextCount, eventEnumerationIndex)));
 
             var emulatorCommandablesCount = this.Emulator.DeviceTemplate.GetComponentMaximumQuantity("BacnetMultiStateValueWithPriority");
@@ -521,7 +521,7 @@ namespace Braretix.Emulator.Device.Configuration.MSTP.Conversion.Converters
 
             // Byte 32 is the engineering unit; an unknown unit produces an empty Units element.
             configuration.Add(new XElement("Units", Braretix.Network.Data.Units.UnitsManager.GetUnit((Braretix.Network.Data.Units.EngineeringUnits)Data[32])?.Name));
-            configuration.Add(new XElement("RelinquishDefault", BinaryConverter.ToSingle(Data, 42, Endianness.Big)));
+            configuration.Add(new XElement("RelinquishDefault", BinaryConverter.ToSingle(Data, 42, Endianness.BigEndian)));
 
             var emulatorCommandablesCount = this.Emulator.DeviceTemplate.GetComponentMaximumQuantity("BacnetAnalogValueWithPriority");
             var isCommandable = Index <= emulatorCommandablesCount;

@@ -50,7 +50,7 @@ namespace Braretix.Emulator.Device.Configuration.MSTP.IO.VAV
                 // priority-array index, not through a memory-element write.
                 case BacnetMstpMemoryElement.InternalActuatorDamperPosition:
                     var priority = (Manager.Emulator.GetService<ControlEngine.ControlEngine>() as IBacnetControlEngine).DefaultPriorityArrayWriteIndex;
-                    WriteProperty(PropertyIdentifier.PropPresentValue, -1, priority, value);
+                    WriteProperty(PropertyIdentifier.PresentValue, -1, priority, value);
                     break;
                 case BacnetMstpMemoryElement.InternalActuatorGetClose:
                 // Reading the get-open and get-close requests is accepted but has no effect. Any

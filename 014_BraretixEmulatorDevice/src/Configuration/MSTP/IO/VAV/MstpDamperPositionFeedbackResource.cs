@@ -42,7 +42,7 @@ namespace Braretix.Emulator.Device.Configuration.MSTP.IO.VAV
                 // priority-array index, so it follows the same priority rules as a network write.
                 case BacnetMstpMemoryElement.DpFeedbackPosition:
                     var priority = (Manager.Emulator.GetService<ControlEngine.ControlEngine>() as IBacnetControlEngine).DefaultPriorityArrayWriteIndex;
-                    WriteProperty(PropertyIdentifier.PropPresentValue, -1, priority, value);
+                    WriteProperty(PropertyIdentifier.PresentValue, -1, priority, value);
                     break;
                 default:
                     throw new NotSupportedException(string.Format("{0}::WriteMemoryElementValue::default::the MemoryElement {1} not supported.", GetType().Name, memoryElementType));

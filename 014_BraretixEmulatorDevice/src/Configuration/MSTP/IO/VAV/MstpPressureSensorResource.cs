@@ -49,7 +49,7 @@ namespace Braretix.Emulator.Device.Configuration.MSTP.IO.VAV
                 // priority.
                 case BacnetMstpMemoryElement.DiffPressureValue:
                     var priority = (Manager.Emulator.GetService<ControlEngine.ControlEngine>() as IBacnetControlEngine).DefaultPriorityArrayWriteIndex;
-                    WriteProperty(PropertyIdentifier.PropPresentValue, -1, priority, value);
+                    WriteProperty(PropertyIdentifier.PresentValue, -1, priority, value);
                     break;
                 default:
                     throw new NotSupportedException(string.Format("{0}::WriteMemoryElementValue::default::the MemoryElement {1} not supported.", GetType().Name, memoryElementType));

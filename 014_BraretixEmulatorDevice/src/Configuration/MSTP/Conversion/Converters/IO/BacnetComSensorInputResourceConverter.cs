@@ -100,13 +100,13 @@ namespace Braretix.Emulator.Device.Configuration.MSTP.Conversion.Converters.IO
                 switch (Category)
                 {
                     case SignalCategoryEnum.Analog:
-                        return ObjectType.ObjectTypeAnalogInput;
+                        return ObjectType.AnalogInput;
 
                     case SignalCategoryEnum.Binary:
-                        return ObjectType.ObjectTypeBinaryInput;
+                        return ObjectType.BinaryInput;
 
                     case SignalCategoryEnum.MultiState:
-                        return ObjectType.ObjectTypeMultiStateInput;
+                        return ObjectType.MultiStateInput;
 
                     default:
                         throw new NotSupportedException(string.Format("{0} is not supported object type on ComSensor for resource {1}", Category, Index));

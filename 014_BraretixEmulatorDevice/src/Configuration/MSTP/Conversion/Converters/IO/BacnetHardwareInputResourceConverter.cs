@@ -72,26 +72,26 @@ namespace Braretix.Emulator.Device.Configuration.MSTP.Conversion.Converters.IO
             configuration.Add(new XElement("CovIncrement", BinaryConverter.ToSingle(Data, 324, Endianness.BigEndian)));
 
             // Add Object Identifier
-            var objectType = Data[328] == 2 ? ObjectType.ObjectTypeMultiStateInput :
-                Data[328] == 1 ? ObjectType.ObjectTypeBinaryInput : ObjectType.ObjectTypeAnalogInput;
+            var objectType = Data[328] == 2 ? ObjectType.MultiStateInput :
+                Data[328] == 1 ? ObjectType.BinaryInput : ObjectType.AnalogInput;
             configuration.Add(new XElement("ObjectIdentifier", string.Format("{0},{1}", objectType, Index)));
 
             // The default value is a big-endian float at byte 27, well ahead of the BACnet block.
             var defaultValue = BinaryConverter.ToSingle(Data, 27, Endianness.BigEndian);
-            if (objectType == ObjectType.ObjectTypeAnalogInput)
+            if (objectType == ObjectType.AnalogInput)
             {
                 m_Category = SignalCategoryEnum.Analog;
                 configuration.Add(new XElement("Units", UnitsManager.GetUnit((EngineeringUnits)Data[319])?.Name));
                 configuration.Add(new XElement("Default", defaultValue));
             }
-            else if (objectType == ObjectType.ObjectTypeBinaryInput)
+            else if (objectType == ObjectType.BinaryInput)
             {
                 m_Category = SignalCategoryEnum.Binary;
                 configuration.Add(new XElement("Default", Convert.ToInt32(defaultValue)));
                 // Bit 0 of byte 2 sets reverse action for binary inputs only.
                 configuration.Add(new XElement("ReverseAction", Convert.ToBoolean(Data[2] & (byte)1)));
             }
-            else if (objectType == ObjectType.ObjectTypeMultiStateInput)
+            else if (objectType == ObjectType.MultiStateInput)
             {
                 m_Category = SignalCategoryEnum.MultiState;
                 // Add defult value

@@ -75,15 +75,15 @@ namespace Braretix.Emulator.Device.Configuration.MSTP.Conversion.Converters.IO
             configuration.Add(new XElement("CovIncrement", BinaryConverter.ToSingle(Data, 57, Endianness.BigEndian)));
 
             // Add Object Identifier
-            var objectType = Data[61] == 2 ? ObjectType.ObjectTypeMultiStateOutput :
-                Data[61] == 1 ? ObjectType.ObjectTypeBinaryOutput : ObjectType.ObjectTypeAnalogOutput;
+            var objectType = Data[61] == 2 ? ObjectType.MultiStateOutput :
+                Data[61] == 1 ? ObjectType.BinaryOutput : ObjectType.AnalogOutput;
             // Any value of byte 61 other than 1 or 2 falls back to an analog output.
             configuration.Add(new XElement("ObjectIdentifier", string.Format("{0},{1}", objectType, Index)));
 
             // Every type reads its default from the float at byte 16; binary and multi-state types
             // round it to an integer.
             var defaultValue = BinaryConverter.ToSingle(Data, 16, Endianness.BigEndian);
-            if (objectType == ObjectType.ObjectTypeAnalogOutput)
+            if (objectType == ObjectType.AnalogOutput)
             {
                 // Category must be set before SetupEventConfig runs, because the event settings
                 // depend on it.
@@ -91,12 +91,12 @@ namespace Braretix.Emulator.Device.Configuration.MSTP.Conversion.Converters.IO
                 configuration.Add(new XElement("Units", UnitsManager.GetUnit((EngineeringUnits)Data[52])?.Name));
                 configuration.Add(new XElement("RelinquishDefault", defaultValue));
             }
-            else if (objectType == ObjectType.ObjectTypeBinaryOutput)
+            else if (objectType == ObjectType.BinaryOutput)
             {
                 m_Category = SignalCategoryEnum.Binary;
                 configuration.Add(new XElement("Default", Convert.ToInt32(defaultValue)));
             }
-            else if (objectType == ObjectType.ObjectTypeMultiStateOutput)
+            else if (objectType == ObjectType.MultiStateOutput)
             {
                 m_Category = SignalCategoryEnum.MultiState;
                 // Add defult value

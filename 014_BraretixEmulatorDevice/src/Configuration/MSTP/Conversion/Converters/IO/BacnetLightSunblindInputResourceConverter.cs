@@ -51,7 +51,7 @@ namespace Braretix.Emulator.Device.Configuration.MSTP.Conversion.Converters.IO
         {
             get
             {
-                return ObjectType.ObjectTypeMultiStateInput;
+                return ObjectType.MultiStateInput;
             }
         }
 

@@ -73,8 +73,8 @@ namespace Braretix.Emulator.Device.Configuration.MSTP.Conversion.Converters.IO
             configuration.Add(new XElement("ExtensionBoxOutput", Data[1]));
             configuration.Add(new XElement("Type", Data[2]));
             configuration.Add(new XElement("RampDimmingManagement", Data[3]));
-            configuration.Add(new XElement("FadeTime", BinaryConverter.ToSingle(Data, 4, Endianness.Big)));
-            configuration.Add(new XElement("RelinquishDefault", BinaryConverter.ToSingle(Data, 8, Endianness.Big)));
+            configuration.Add(new XElement("FadeTime", BinaryConverter.ToSingle(Data, 4, Endianness.BigEndian)));
+            configuration.Add(new XElement("RelinquishDefault", BinaryConverter.ToSingle(Data, 8, Endianness.BigEndian)));
             configuration.Add(new XElement("Options", Data[12]));
         }
 

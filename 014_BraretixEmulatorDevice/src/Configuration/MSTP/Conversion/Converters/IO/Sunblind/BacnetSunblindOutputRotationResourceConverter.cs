@@ -112,7 +112,7 @@ namespace Braretix.Emulator.Device.Configuration.MSTP.Conversion.Converters.IO.S
         {
             get
             {
-                return ObjectType.ObjectTypeAnalogOutput;
+                return ObjectType.AnalogOutput;
             }
         }
 

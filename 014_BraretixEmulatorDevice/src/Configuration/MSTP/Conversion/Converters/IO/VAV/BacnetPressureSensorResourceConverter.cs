@@ -52,7 +52,7 @@ namespace Braretix.Emulator.Device.Configuration.MSTP.Conversion.Converters.IO.V
         {
             get
             {
-                return ObjectType.ObjectTypeAnalogInput;
+                return ObjectType.AnalogInput;
             }
         }
 

@@ -88,7 +88,7 @@ namespace Braretix.Emulator.Device.Configuration.MSTP.Conversion.Converters.IO.V
         {
             get
             {
-                return ObjectType.ObjectTypeAnalogOutput;
+                return ObjectType.AnalogOutput;
             }
         }
 
@@ -146,7 +146,7 @@ namespace Braretix.Emulator.Device.Configuration.MSTP.Conversion.Converters.IO.V
         {
             get
             {
-                return ObjectType.ObjectTypeAnalogInput;
+                return ObjectType.AnalogInput;
             }
         }
 
