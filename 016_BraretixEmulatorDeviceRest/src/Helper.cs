@@ -27,11 +27,12 @@ namespace Braretix.Emulator.Device.Rest
         /// <summary>
         /// Folder the uploaded multipart contents are buffered in
         /// </summary>
-        public string TempFolder { get; } = Path.GetTempPath();
+        public string TempFolder { get; } = Path.Combine(Path.GetTempPath(), "BraretixEmulator");
 
         // private for singleton
         private Helper()
         {
+            Directory.CreateDirectory(TempFolder);
         }
     }
 }

@@ -82,7 +82,7 @@ namespace Braretix.Emulator.Device.FileSystem
         private string CombineWithRoot(string relativePath)
         {
             // Uploaded contents are buffered in the temp folder and handed over by absolute path
-            if (Path.IsPathRooted(relativePath) && Path.GetFullPath(relativePath).StartsWith(Path.GetFullPath(Braretix.Emulator.Device.Rest.Helper.Instance.TempFolder), StringComparison.OrdinalIgnoreCase))
+            if (Path.IsPathRooted(relativePath) && Path.GetFullPath(relativePath).StartsWith(Path.GetFullPath(Braretix.Emulator.Device.Rest.Helper.Instance.TempFolder) + Path.DirectorySeparatorChar, StringComparison.OrdinalIgnoreCase))
                 return relativePath;
             var combined = Path.Combine(FilesRootFolder ?? string.Empty, relativePath);
             var root = Path.GetFullPath(string.IsNullOrEmpty(FilesRootFolder) ? "." : FilesRootFolder)
