@@ -15,7 +15,7 @@ Namespace Bindings
         Public Sub New()
         End Sub
 
-        Public ReadOnly Property ValueType As Type
+        Public ReadOnly Property ValueType As Type Implements IBindingTarget.ValueType
             Get
                 'A Missing/undefined source value can be assigned to any target type
                 '=> consider the type is null, matching any target type
@@ -23,7 +23,7 @@ Namespace Bindings
             End Get
         End Property
 
-        Public Property Value As Object
+        Public Property Value As Object Implements IBindingTarget.Value
             Get
                 Return Nothing
             End Get
@@ -34,13 +34,13 @@ Namespace Bindings
             End Set
         End Property
 
-        Public ReadOnly Property IsBound As Boolean
+        Public ReadOnly Property IsBound As Boolean Implements IBindingTarget.IsBound
             Get
                 Return (m_Binding IsNot Nothing)
             End Get
         End Property
 
-        Public ReadOnly Property Binding As IBinding
+        Public ReadOnly Property Binding As IBinding Implements IBindingTarget.Binding
             Get
                 Return m_Binding
             End Get
@@ -52,8 +52,8 @@ Namespace Bindings
         ''' </summary>
         Public Property MissingObjectRepresentation As String
 
-        Public Event ValueChanged As EventHandler(Of BindingTargetValueChangedEventArgs)
-        Public Event BindingChanged As IBindingTarget.BindingChangedEventHandler
+        Public Event ValueChanged As EventHandler(Of BindingTargetValueChangedEventArgs) Implements IBindingTarget.ValueChanged
+        Public Event BindingChanged As IBindingTarget.BindingChangedEventHandler Implements IBindingTarget.BindingChanged
 
         ''' <summary>
         ''' The first binding wins unless force is True; with force, Nothing clears it. No

@@ -12,10 +12,12 @@ Namespace Collections
 		''' TreeNodeEventArgs of the same node type.
 		''' </summary>
 		Delegate Sub NodeRemovedEventHandler(ByVal sender As Object, ByVal e As TreeNodeEventArgs(Of T))
+		Event NodeRemoved As NodeRemovedEventHandler
 		Sub NotifyNodeRemoved(ByVal node As ITreeNode(Of T), ByVal container As ITreeNodeContainer(Of T))
 
 		Delegate Sub NodeAddedEventHandler(ByVal sender As Object, _
 																			 ByVal e As TreeNodeEventArgs(Of T))
+		Event NodeAdded As NodeAddedEventHandler
 		Sub NotifyNodeAdded(ByVal node As ITreeNode(Of T), ByVal container As ITreeNodeContainer(Of T))
 #End Region
 

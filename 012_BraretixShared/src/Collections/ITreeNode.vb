@@ -26,6 +26,12 @@ Namespace Collections
 
         Sub Remove()
 
+        ReadOnly Property Tree As ITree(Of T)
+        ReadOnly Property ParentNode As ITreeNode(Of T)
+        ReadOnly Property ParentContainer As ITreeNodeContainer(Of T)
+        ReadOnly Property RootNode As ITreeNode(Of T)
+        ReadOnly Property IsRoot As Boolean
+
 #End Region
 
     End Interface

@@ -121,8 +121,34 @@ Public MustInherit Class TreeNodeComponent(Of T As {ITreeNode(Of T), IObjectProp
         MyBase.InitializeProperties()
 
         AddProperty(New GenericProperty(Of TreeNodeComponentCollection(Of T))(Me, "ChildNodesProp", New TreeNodeComponentCollection(Of T)(Me)))
+        AttachChildNodes(Nothing, ChildNodesProp.Value)
 
         Save()
+    End Sub
+
+    ''' <summary>
+    ''' Routes the child list's events to the OnChildNode hooks; only the list the property holds is followed.
+    ''' </summary>
+    Private Sub AttachChildNodes(ByVal oldNodes As TreeNodeComponentCollection(Of T), ByVal newNodes As TreeNodeComponentCollection(Of T))
+        If oldNodes IsNot Nothing Then
+            RemoveHandler oldNodes.Inserting, AddressOf OnChildNodeAdding
+            RemoveHandler oldNodes.Inserted, AddressOf OnChildNodeAdded
+            RemoveHandler oldNodes.Removed, AddressOf OnChildNodeRemoved
+        End If
+        If newNodes IsNot Nothing Then
+            AddHandler newNodes.Inserting, AddressOf OnChildNodeAdding
+            AddHandler newNodes.Inserted, AddressOf OnChildNodeAdded
+            AddHandler newNodes.Removed, AddressOf OnChildNodeRemoved
+        End If
+    End Sub
+
+    Protected Overridable Sub OnChildNodeAdding(ByVal sender As Object, ByVal e As CancelPowerListEventArgs(Of T))
+    End Sub
+
+    Protected Overridable Sub OnChildNodeAdded(ByVal sender As Object, ByVal e As PowerListEventArgs(Of T))
+    End Sub
+
+    Protected Overridable Sub OnChildNodeRemoved(ByVal sender As Object, ByVal e As PowerListEventArgs(Of T))
     End Sub
 
     ''' <summary>
@@ -153,6 +179,7 @@ Public MustInherit Class TreeNodeComponent(Of T As {ITreeNode(Of T), IObjectProp
             If e.RootEvent.NewValue IsNot Nothing Then
                 DirectCast(e.RootEvent.NewValue, TreeNodeComponentCollection(Of T)).SetOwner(Me)
             End If
+            AttachChildNodes(e.RootEvent.OldValue, e.RootEvent.NewValue)
         End If
 
         ' Only nodes attached to a tree report changes, and that tree must be a TreeComponent(Of
@@ -212,7 +239,7 @@ Public MustInherit Class TreeNodeComponent(Of T As {ITreeNode(Of T), IObjectProp
         End Get
     End Property
 
-    Public Sub Remove()
+    Public Sub Remove() Implements ITreeNode(Of T).Remove
         ' Does nothing for a detached node.
         If ParentContainer IsNot Nothing Then
             ParentContainer.ChildNodes.Remove(Me)

@@ -1,5 +1,5 @@
 Namespace Runtime
-Public Class RecursionScope
+Partial Public Class RecursionScope
 Implements IDisposable
 
 #Region " Properties "

@@ -24,7 +24,7 @@ Namespace Runtime
 
 	End Class
 
-	Public Class RecursionScope
+	Partial Public Class RecursionScope
 
 	End Class
 

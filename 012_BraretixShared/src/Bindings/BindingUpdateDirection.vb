@@ -1,0 +1,10 @@
+Namespace Bindings
+''' <summary>
+''' The way a value is copied along a binding.
+''' </summary>
+Public Enum BindingUpdateDirection
+    None = 0
+    SourceFromTarget = 1
+    TargetFromSource = 2
+End Enum
+End Namespace

@@ -1,0 +1,10 @@
+Namespace Collections
+
+    ''' <summary>
+    ''' The root container of a tree of nodes.
+    ''' </summary>
+    Public Interface ITree(Of T As ITreeNode(Of T))
+        Inherits ITreeNodeContainer(Of T)
+
+    End Interface
+End Namespace
