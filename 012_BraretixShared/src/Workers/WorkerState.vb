@@ -1,0 +1,7 @@
+Namespace Workers
+Public Enum WorkerState
+    Stopped
+    Idle
+    Working
+End Enum
+End Namespace
