@@ -5,9 +5,9 @@ Namespace Properties
   ''' </summary>
   <Flags()>
   Public Enum AttributeResolutionMethod
-    Static = 1
+    [Static] = 1
     Dynamic = 2
     External = 4
-    [Default] = Static Or Dynamic Or External
+    [Default] = [Static] Or Dynamic Or External
   End Enum
 End Namespace
