@@ -70,6 +70,8 @@ Namespace Collections
 
 		Public Event Removed As RemovedEventHandler
 
+		Public Event Moved(ByVal sender As Object, ByVal e As PowerListMoveEventArgs(Of T))
+
 #End Region
 
 #Region " PROPRIÉTÉS PUBLIQUES "
@@ -753,6 +755,8 @@ Namespace Collections
 				Me.m_Elements.Insert(newIndex, item)
 
 			End If
+
+			RaiseEvent Moved(Me, New PowerListMoveEventArgs(Of T)(currentIndex, Me.IndexOf(item), item))
 
 		End Sub
 

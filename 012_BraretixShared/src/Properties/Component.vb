@@ -156,9 +156,9 @@ Namespace Properties
 
 #Region " Events "
 
-        Public Event PropertyValueChanging As IObjectPropertyContainer.PropertyValueChangingEventHandler
-        Public Event PropertyChanged As IObjectPropertyContainer.PropertyChangedEventHandler
-        Public Event PropertyChangeCancelled As IObjectPropertyContainer.PropertyChangeCancelledEventHandler
+        Public Event PropertyValueChanging As IObjectPropertyContainer.PropertyValueChangingEventHandler Implements IObjectPropertyContainer.PropertyValueChanging
+        Public Event PropertyChanged As IObjectPropertyContainer.PropertyChangedEventHandler Implements IObjectPropertyContainer.PropertyChanged
+        Public Event PropertyChangeCancelled As IObjectPropertyContainer.PropertyChangeCancelledEventHandler Implements IObjectPropertyContainer.PropertyChangeCancelled
         Public Event BatchUpdateStarted(ByVal sender As Object, ByVal e As EventArgs) Implements IBatchUpdatable.BatchUpdateStarted
         Public Event BatchUpdateFinished(ByVal sender As Object, ByVal e As EventArgs) Implements IBatchUpdatable.BatchUpdateFinished
 

@@ -165,6 +165,10 @@ Namespace Properties
 		Delegate Sub PropertyChangeCancelledEventHandler(ByVal sender As Object, _
 																						 ByVal e As PropertyValueChangeCancelledEventArgs)
 
+		Event PropertyValueChanging As PropertyValueChangingEventHandler
+		Event PropertyChanged As PropertyChangedEventHandler
+		Event PropertyChangeCancelled As PropertyChangeCancelledEventHandler
+
 #End Region
 
 	End Interface

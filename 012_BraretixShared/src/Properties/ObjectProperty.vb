@@ -527,7 +527,7 @@ Namespace Properties
     ''' Nothing is stored as String.Empty and enums as Int32. Deserialize passes the stored value to
     ''' FastSetValue as it is, so a Nothing value comes back as String.Empty.
     ''' </summary>
-    Public Overridable Sub Serialize(ByVal info As Runtime.Serialization.SerializationInfo)
+    Public Overridable Sub Serialize(ByVal info As System.Runtime.Serialization.SerializationInfo)
       If (Me.Value Is Nothing) Then
         info.AddValue(Me.Name, String.Empty)
       ElseIf (Me.ValueType.IsEnum) Then
@@ -537,7 +537,7 @@ Namespace Properties
       End If
     End Sub
 
-    Public Overridable Sub Deserialize(ByVal info As Runtime.Serialization.SerializationInfo)
+    Public Overridable Sub Deserialize(ByVal info As System.Runtime.Serialization.SerializationInfo)
       Dim value As Object = Nothing
 
       If (Serialization.SerializationTools.TryGetElementInSerializationInfo(info, Me.Name, value)) Then

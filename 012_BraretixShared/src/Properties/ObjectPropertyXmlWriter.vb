@@ -46,13 +46,13 @@ Namespace Properties
       Return result
     End Function
 
-    Protected Overrides Function InternalWriteToXmlNode(node As System.Xml.XmlNode, createContainerNode As Boolean) As System.Xml.XmlNode
+    Protected Overloads Overrides Function InternalWriteToXmlNode(node As System.Xml.XmlNode, createContainerNode As Boolean) As System.Xml.XmlNode
       ' The base write path ignores createContainerNode and emits property attributes through
       ' OnDefaultWriteXmlAttributes.
       Return InternalWriteToXmlNode(node, AddressOf OnDefaultWriteXmlAttributes)
     End Function
 
-    Protected Overridable Function InternalWriteToXmlNode(node As System.Xml.XmlNode, customAttributesWriterCallback As Action(Of ObjectProperty, Attribute, System.Xml.XmlNode)) As System.Xml.XmlNode
+    Protected Overloads Overridable Function InternalWriteToXmlNode(node As System.Xml.XmlNode, customAttributesWriterCallback As Action(Of ObjectProperty, Attribute, System.Xml.XmlNode)) As System.Xml.XmlNode
       Dim xmlNode As System.Xml.XmlNode = GetNodeForWriting(node, customAttributesWriterCallback)
       ' Order matters: a container value is delegated whole, even when the property also has
       ' children or the value is a list. A list is reached only when there are no child

@@ -101,7 +101,7 @@ Public MustInherit Class TreeNodeComponent(Of T As {ITreeNode(Of T), IObjectProp
         End Get
     End Property
 
-    Public Overridable ReadOnly Property RootNode As ITreeNode(Of T)
+    Public Overridable ReadOnly Property RootNode As ITreeNode(Of T) Implements ITreeNode(Of T).RootNode
         Get
             If ParentNode Is Nothing Then
                 Return Me

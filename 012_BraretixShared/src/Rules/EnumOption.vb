@@ -49,7 +49,7 @@ Public Class EnumOption
         Return Members
     End Function
 
-    Public Shadows Property NumericValue As Double
+    Public Shadows Property NumericValue As Double Implements IEnumMemberProvider.NumericValue
         Get
             Return Value
         End Get
