@@ -261,6 +261,13 @@ Namespace Collections
 
 		End Sub
 
+		Public Sub FastClear()
+
+			' Empties the list at once, without Removing or Removed events.
+			Me.m_Elements.Clear()
+
+		End Sub
+
 		Public Sub Clear() Implements ICollection(Of T).Clear
 
 			' Each element raises Removing and may be kept, so Count can be above zero afterwards.

@@ -50,7 +50,7 @@ Namespace Collections
 				Exit Function
 			End If
 
-			stack.Push(DirectCast(container.GetEnumerator, IEnumerator(Of T)))
+			stack.Push(DirectCast(container.ChildNodes.GetEnumerator, IEnumerator(Of T)))
 
 			While stack.Count > 0
 
@@ -60,7 +60,7 @@ Namespace Collections
 
 					current = children.Current
 
-					If mode = TreeDepthFirstTraversalMode.ProcessTopBeforeBottom Then
+					If mode = TreeDepthFirstTraversalMode.PreOrder Then
 
 						Yield current
 
@@ -70,7 +70,7 @@ Namespace Collections
 
 						stack.Push(DirectCast(current.ChildNodes.GetEnumerator, IEnumerator(Of T)))
 
-					ElseIf mode = TreeDepthFirstTraversalMode.ProcessBottomBeforeTop Then
+					ElseIf mode = TreeDepthFirstTraversalMode.PostOrder Then
 
 						Yield current
 
@@ -83,7 +83,7 @@ Namespace Collections
 					' In bottom-before-top mode a parent is yielded once its children are
 					' exhausted, because the enumerator below still points at it. Example: A with
 					' children B and C gives B, C, A.
-					If mode = TreeDepthFirstTraversalMode.ProcessBottomBeforeTop AndAlso stack.Count > 0 Then
+					If mode = TreeDepthFirstTraversalMode.PostOrder AndAlso stack.Count > 0 Then
 
 						Yield stack.Peek.Current
 

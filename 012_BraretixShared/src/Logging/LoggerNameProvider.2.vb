@@ -40,6 +40,12 @@ Namespace Logging
 			End Get
 		End Property
 
+		Public Shared ReadOnly Property Extensions() As String
+			Get
+				Return "ExtensionsLogger"
+			End Get
+		End Property
+
 		Public Shared ReadOnly Property XmlTools() As String
 			Get
 				Return "XmlToolsLogger"

@@ -53,8 +53,8 @@ Namespace Properties
             ' Nothing is accepted and gives an attribute with no provider. Any other type must
             ' implement IObjectAttributeProvider, or the attribute throws ArgumentException when
             ' it is constructed.
-            If providerType IsNot Nothing AndAlso Not GetType(IObjectAttributeProvider).IsAssignableFrom(providerType) Then
-                Throw New ArgumentException(String.Format("{0} does not implement {1}", providerType.FullName, NameOf(IObjectAttributeProvider)), NameOf(providerType))
+            If providerType IsNot Nothing AndAlso Not GetType(IObjectPropertyContainerAttributeProvider).IsAssignableFrom(providerType) Then
+                Throw New ArgumentException(String.Format("{0} does not implement {1}", providerType.FullName, NameOf(IObjectPropertyContainerAttributeProvider)), NameOf(providerType))
             End If
 
             m_ProviderType = providerType

@@ -5,6 +5,7 @@ Namespace Properties
   ''' reported through <see cref="OnAttributesChanged"/> and the AttributesChanged event.
   ''' </summary>
   Public MustInherit Class ObjectMember
+    Implements IOwnedObject
 
 #Region " Fields "
 
@@ -26,7 +27,7 @@ Namespace Properties
 
 #Region " Properties "
 
-    Public ReadOnly Property Owner As Object
+    Public ReadOnly Property Owner As Object Implements IOwnedObject.Owner
       Get
         Return m_Owner
       End Get
@@ -39,9 +40,30 @@ Namespace Properties
     End Property
 
     ''' <summary>
+    ''' The DisplayNameAttribute text, else the name.
+    ''' </summary>
+    Public Overridable ReadOnly Property DisplayName As String
+      Get
+        Dim attr As System.ComponentModel.DisplayNameAttribute = GetAttribute(Of System.ComponentModel.DisplayNameAttribute)(True)
+        Return If(attr Is Nothing, Name, attr.DisplayName)
+      End Get
+    End Property
+
+    ''' <summary>
+    ''' The owner's CLR member of the same name, or Nothing.
+    ''' </summary>
+    Public ReadOnly Property DeclaringReflectionMember As System.Reflection.MemberInfo
+      Get
+        If m_Owner Is Nothing Then Return Nothing
+        Dim memberInfo As DynamicMemberInfo = DynamicObjectTypeRepository.GetObjectMemberInfo(m_Owner.GetType(), m_Name)
+        Return If(memberInfo Is Nothing, Nothing, memberInfo.ReflectionMember)
+      End Get
+    End Property
+
+    ''' <summary>
     ''' Built on first use from the owner type's member attributes.
     ''' </summary>
-    Private ReadOnly Property Attributes As DynamicAttributeCollection
+    Public ReadOnly Property Attributes As DynamicAttributeCollection
       Get
         If m_Attributes Is Nothing Then
           Dim staticAttributes As List(Of Attribute) = If(m_Owner Is Nothing, New List(Of Attribute), DynamicObjectTypeRepository.GetObjectMemberAttributes(m_Owner.GetType(), m_Name))
@@ -140,6 +162,10 @@ Namespace Properties
 
     Public Sub RemoveAttribute(Of T)()
       Attributes.RemoveAttribute(Of T)()
+    End Sub
+
+    Public Sub ChangeAttributes(ByVal changes As AttributeChangeCollection)
+      Attributes.ChangeAttributes(changes)
     End Sub
 
 #End Region

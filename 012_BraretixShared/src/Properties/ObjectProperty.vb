@@ -73,7 +73,7 @@ Namespace Properties
         End If
 
 
-        Dim readOnlyAttr2 As ComponentModel.ReadOnlyAttribute = CType(Me.GetAttribute(GetType(ComponentModel.ReadOnlyAttribute), True), ComponentModel.ReadOnlyAttribute)
+        Dim readOnlyAttr2 As System.ComponentModel.ReadOnlyAttribute = CType(Me.GetAttribute(GetType(System.ComponentModel.ReadOnlyAttribute), True), System.ComponentModel.ReadOnlyAttribute)
 
         If (readOnlyAttr2 IsNot Nothing AndAlso readOnlyAttr2.IsReadOnly) Then
           Return True
@@ -111,7 +111,7 @@ Namespace Properties
 
     Public Overridable ReadOnly Property DefaultValue() As Object
       Get
-        Dim defaultAttr As ComponentModel.DefaultValueAttribute = CType(Me.GetAttribute(GetType(ComponentModel.DefaultValueAttribute), True), ComponentModel.DefaultValueAttribute)
+        Dim defaultAttr As System.ComponentModel.DefaultValueAttribute = CType(Me.GetAttribute(GetType(System.ComponentModel.DefaultValueAttribute), True), System.ComponentModel.DefaultValueAttribute)
 
         If (defaultAttr IsNot Nothing) Then
           Return defaultAttr.Value
@@ -233,7 +233,7 @@ Namespace Properties
     ''' uses FastSetValue.
     ''' </summary>
     Public Sub ResetToDefault()
-      If (Me.HasAttribute(GetType(ComponentModel.DefaultValueAttribute), True)) Then
+      If (Me.HasAttribute(GetType(System.ComponentModel.DefaultValueAttribute), True)) Then
         ' We set the default value as defined by the explorer.
         Me.SetValue(Me.DefaultValue)
       End If

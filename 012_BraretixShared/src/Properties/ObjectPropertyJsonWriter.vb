@@ -310,7 +310,7 @@ Namespace Properties
             Dim repAtrr As ValueRepresentationAttribute = DirectCast(Me.ObjectToWrite.GetAttribute(GetType(ValueRepresentationAttribute)), ValueRepresentationAttribute)
             If repAtrr IsNot Nothing AndAlso repAtrr.Representation = ValueRepresentation.AsString Then
                Dim enumValue As String = value.ToString()
-               Dim altRepMap As EnumMemberRepresentationMap = Me.AttributeResolver.GetJsonPropertyEnumMemberRepresentationMap(Me.ObjectToWrite)
+               Dim altRepMap As Tools.RepresentationMap = Me.AttributeResolver.GetJsonPropertyEnumMemberRepresentationMap(Me.ObjectToWrite)
                ' AsString maps the member name through the alternate representation map. Otherwise
                ' the enum is written as its integer.
                Return altRepMap.GetAlternateRepresentation(enumValue)
@@ -329,7 +329,7 @@ Namespace Properties
             'rather than with the defined type.
             Dim num_rep_attr As ValueRepresentationAttribute = DirectCast(Me.ObjectToWrite.GetAttribute(GetType(ValueRepresentationAttribute)), ValueRepresentationAttribute)
             If num_rep_attr IsNot Nothing Then
-               If num_rep_attr.Representation = ValueRepresentation.AsNumber Then
+               If num_rep_attr.Representation = ValueRepresentation.AsNumeric Then
                   ' ToInt32 rounds to the nearest even integer, so 2.5 gives 2 and 3.5 gives 4.
                   ' Values outside the Int32 range throw.
                   Return CType(value, IConvertible).ToInt32(CultureInfo.InvariantCulture)

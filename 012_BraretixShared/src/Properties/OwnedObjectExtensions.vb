@@ -8,6 +8,7 @@ Namespace Properties
 		''' <summary>
 		''' Gets the owners up to the targeted owner.
 		''' </summary>	
+		<System.Runtime.CompilerServices.Extension()>
 		Public Function OwnersUpTo(thisOwnedObject As IOwnedObject, targetedOwner As Object) As IEnumerable(Of Object)
 			Dim ownersEnum As New List(Of Object)
 
@@ -34,6 +35,7 @@ Namespace Properties
 		''' <summary>
 		''' Determines whether the object is owned under the given object.
 		''' </summary>	
+		<System.Runtime.CompilerServices.Extension()>
 		Public Function IsOwnedUnder(thisOwnedObject As IOwnedObject, possibleOwner As Object) As Boolean
 			Dim nextLevelOwnedObject As IOwnedObject = thisOwnedObject
 
@@ -50,6 +52,7 @@ Namespace Properties
 		''' <summary>
 		''' Determines whether the object is owned under an object of the given type.
 		''' </summary>	
+		<System.Runtime.CompilerServices.Extension()>
 		Public Function IsOwnedUnder(Of T)(thisOwnedObject As IOwnedObject) As Boolean
 			Return NearestOwner(Of T)(thisOwnedObject) IsNot Nothing
 		End Function
@@ -57,6 +60,7 @@ Namespace Properties
 		''' <summary>
 		''' Gets the nearest owner.
 		''' </summary>	
+		<System.Runtime.CompilerServices.Extension()>
 		Public Function NearestOwner(Of T)(thisOwnedObject As IOwnedObject) As T
 			' The direct owner is checked first, so the closest match wins. The chain end yields
 			' the default of T.
@@ -72,6 +76,7 @@ Namespace Properties
 		''' <summary>
 		''' Gets the nearest owner.
 		''' </summary>	
+		<System.Runtime.CompilerServices.Extension()>
 		Public Function NearestOwner(thisOwnedObject As IOwnedObject, ownerTypes As Type()) As Object
 			' Within one level any listed type matches. A nearer level wins over the order of
 			' ownerTypes.
@@ -91,6 +96,7 @@ Namespace Properties
 		''' <summary>
 		''' Gets the furthest owner.
 		''' </summary>	
+		<System.Runtime.CompilerServices.Extension()>
 		Public Function FurthestOwner(thisOwnedObject As IOwnedObject) As Object
 			' With Object, this gives the topmost non-Nothing owner.
 			Return FurthestOwner(Of Object)(thisOwnedObject)
@@ -99,6 +105,7 @@ Namespace Properties
 		''' <summary>
 		''' Gets the furthest owner.
 		''' </summary>	
+		<System.Runtime.CompilerServices.Extension()>
 		Public Function FurthestOwner(Of T)(thisOwnedObject As IOwnedObject) As T
 			Dim buffer As T = Nothing
 
@@ -120,6 +127,7 @@ Namespace Properties
 		''' <summary>
 		''' Enumerates the owners of the given object.
 		''' </summary>	
+		<System.Runtime.CompilerServices.Extension()>
 		Public Iterator Function Owners(thisOwnedObject As IOwnedObject) As IEnumerable(Of Object)
 			' The chain is read lazily, as it stands at enumeration time. It ends after the first
 			' owner that is not IOwnedObject, and Nothing owners are never yielded.

@@ -242,7 +242,7 @@ Public MustInherit Class TreeNodeComponent(Of T As {ITreeNode(Of T), IObjectProp
     Public Sub Remove() Implements ITreeNode(Of T).Remove
         ' Does nothing for a detached node.
         If ParentContainer IsNot Nothing Then
-            ParentContainer.ChildNodes.Remove(Me)
+            ParentContainer.ChildNodes.Remove(DirectCast(CObj(Me), T))
         End If
     End Sub
 End Class

@@ -17,6 +17,7 @@ Namespace Properties
     ''' will return a string value
     ''' </summary>
     AsString
+    AsHex
   End Enum
 End Namespace
 #End Region

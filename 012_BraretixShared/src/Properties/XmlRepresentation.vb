@@ -13,6 +13,7 @@ Public Enum XmlRepresentation
     ''' Indicates that the xml stream shall include a reference to the item or data as an attribute of the references owner
     ''' </summary>
   AsAttribute
+  AsValue
 End Enum
 #End Region
 

@@ -67,7 +67,7 @@ Namespace Runtime
       AddHandler CurrentDomain.UnhandledException, New UnhandledExceptionEventHandler(AddressOf OnUnhandledException)
       ' ThreadException covers Windows Forms UI-thread exceptions. UnhandledException covers the
       ' rest of the domain.
-      AddHandler Application.ThreadException, New ThreadExceptionEventHandler(AddressOf OnThreadException)
+      AddHandler System.Windows.Forms.Application.ThreadException, New ThreadExceptionEventHandler(AddressOf OnThreadException)
     End Sub
 
     Public Const IsUnhandledNLogPropertyName As String = "isUnhandled"

@@ -180,7 +180,7 @@ Public NotInheritable Class ArrayTools
             Return
         End If
         If comparer Is Nothing Then
-            comparer = Comparer(Of T).Default
+            comparer = System.Collections.Generic.Comparer(Of T).Default
         End If
         ArrayTools.InternalQuickSort(Of T)(elements, index, index + (length - 1), comparer)
     End Sub

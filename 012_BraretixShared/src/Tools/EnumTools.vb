@@ -197,14 +197,14 @@ Namespace Tools
             If member1 Is Nothing AndAlso member2 Is Nothing Then
                 ' Both fields belong to the same enum, so the boxed values compare through the
                 ' enum's own ordering.
-                Return Collections.Comparer.Default.Compare(field1.GetValue(Nothing), field2.GetValue(Nothing))
+                Return System.Collections.Comparer.Default.Compare(field1.GetValue(Nothing), field2.GetValue(Nothing))
             ElseIf (member1 Is Nothing) Then
                 Return 1
             ElseIf (member2 Is Nothing) Then
                 Return -1
             End If
 
-            Return Collections.Comparer.Default.Compare(member1.Order, member2.Order)
+            Return System.Collections.Comparer.Default.Compare(member1.Order, member2.Order)
         End Function
 
 #End Region

@@ -146,7 +146,7 @@ Namespace Tools
                 AdjustTokenPrivileges(tokenHandle, _
                                       False, _
                                       tldp, _
-                                      Runtime.InteropServices.Marshal.SizeOf(tldpWithoutChange), _
+                                      System.Runtime.InteropServices.Marshal.SizeOf(tldpWithoutChange), _
                                       tldpWithoutChange, _
                                       intBufNeeded)
             End If

@@ -177,5 +177,24 @@ Namespace Tools
                 End If
             End If
         End Sub
+        ''' <summary>
+        ''' The number of base-type steps from type up to relatedType (0 for the same type). An
+        ''' interface counts one step above the highest base type still implementing it. Nothing
+        ''' when type is not assignable to relatedType.
+        ''' </summary>
+        Public Shared Function ComputeTypeRelationDepth(ByVal type As Type, ByVal relatedType As Type) As Integer?
+            If type Is Nothing OrElse relatedType Is Nothing OrElse Not relatedType.IsAssignableFrom(type) Then Return Nothing
+
+            Dim depth As Integer = 0
+            Dim current As Type = type
+            While current IsNot Nothing
+                If current Is relatedType Then Return depth
+                If relatedType.IsInterface AndAlso (current.BaseType Is Nothing OrElse Not relatedType.IsAssignableFrom(current.BaseType)) Then Return depth + 1
+                current = current.BaseType
+                depth += 1
+            End While
+            Return depth
+        End Function
+
     End Class
 End Namespace

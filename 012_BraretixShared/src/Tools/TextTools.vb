@@ -187,5 +187,12 @@ Namespace Tools
 
 		End Function
 
+		''' <summary>
+		''' Matches text against a pattern with the VB Like rules (* ? # [..]).
+		''' </summary>
+		Public Shared Function IsTextLike(ByVal text As String, ByVal pattern As String) As Boolean
+			Return text Like pattern
+		End Function
+
 	End Class
 End Namespace

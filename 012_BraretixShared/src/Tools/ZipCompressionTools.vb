@@ -102,7 +102,7 @@ Namespace Tools
         ''' <param name="stream">The zipped stream to decompress.</param>
         Public Shared Function DecompressStreams(ByVal stream As Stream) As List(Of IZipEntry)
             Dim entries As List(Of IZipEntry)
-            Dim zip As ZipFile
+            Dim zip As ICSharpCode.SharpZipLib.Zip.ZipFile
 
             ' The check only rewinds the stream and compares its first two bytes. Deeper structure
             ' errors surface from ZipFile.
@@ -110,7 +110,7 @@ Namespace Tools
 
             entries = New List(Of IZipEntry)()
 
-            zip = New ZipFile(stream)
+            zip = New ICSharpCode.SharpZipLib.Zip.ZipFile(stream)
             ' The ZipFile is not disposed here and does not own the stream. The returned entry
             ' streams read through it, so the source stream must stay open until they are
             ' consumed.
@@ -137,7 +137,7 @@ Namespace Tools
             ' Only ZipException is caught and logged. Other exceptions, such as IOException,
             ' propagate to the caller.
             Try
-                Using zip As ZipFile = New ZipFile(stream)
+                Using zip As ICSharpCode.SharpZipLib.Zip.ZipFile = New ICSharpCode.SharpZipLib.Zip.ZipFile(stream)
                     ' With IsStreamOwner False, disposing the ZipFile leaves the caller's stream
                     ' open.
                     zip.IsStreamOwner = False

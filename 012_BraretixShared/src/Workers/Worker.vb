@@ -462,7 +462,7 @@ Public Class Worker
         For Each item As WorkItem In WorkItems
             ' Relies on enum order: any state up to Ready counts as not yet started. Items are
             ' taken in list order.
-            If item.State <= WorkItemState.Ready AndAlso m_RequestedWorkItems.Contains(item) = False Then
+            If item.State <= WorkItemState.Pending AndAlso m_RequestedWorkItems.Contains(item) = False Then
                 Return item
             End If
         Next

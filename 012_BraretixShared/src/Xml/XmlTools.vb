@@ -264,6 +264,38 @@ Namespace Xml
 
 #End Region
 
+    ''' <summary>
+    ''' Makes any text a valid XML attribute name; characters not allowed are encoded (a space
+    ''' becomes _x0020_), so reading and writing with the same name meet.
+    ''' </summary>
+    Public Shared Function NormalizeAttributeName(ByVal attributeName As String) As String
+      Return XmlConvert.EncodeLocalName(attributeName)
+    End Function
+
+    ''' <summary>
+    ''' The document as indented XML text.
+    ''' </summary>
+    Public Shared Function WriteIndentedXml(ByVal document As XmlDocument) As String
+      Using sw As New StringWriter()
+        Using writer As XmlWriter = XmlWriter.Create(sw, New XmlWriterSettings With {.Indent = True})
+          document.Save(writer)
+        End Using
+        Return sw.ToString()
+      End Using
+    End Function
+
   End Class
+
+  ''' <summary>
+  ''' The <see cref="XmlTools"/> element helpers as extension methods of XmlNode.
+  ''' </summary>
+  Public Module XmlNodeExtensions
+
+    <Extension()>
+    Public Function AppendElement(ByVal parentNode As XmlNode, ByVal elementName As String) As XmlNode
+      Return XmlTools.AppendElement(parentNode, elementName)
+    End Function
+
+  End Module
 
 End Namespace

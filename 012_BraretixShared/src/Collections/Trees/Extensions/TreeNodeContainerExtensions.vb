@@ -11,7 +11,7 @@ Namespace Collections.Trees.Extensions
         <DebuggerStepThrough()>
         Public Iterator Function FlattenNodes(Of T As ITreeNode(Of T))(thisContainer As ITreeNodeContainer(Of T)) As IEnumerable(Of ITreeNode(Of T))
             Dim algorithm = thisContainer.GetDefaultTreeTraversalAlgorythm()
-            For Each item In algorithm.TraverseNodes(thisContainer)
+            For Each item In algorithm.FlattenNodes(thisContainer)
                 Yield item
             Next
         End Function

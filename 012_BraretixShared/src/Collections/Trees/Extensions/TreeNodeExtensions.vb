@@ -73,7 +73,7 @@ Namespace Collections.Trees.Extensions
             If siblingsContainer Is Nothing Then Return
             For Each node In siblingsContainer.ChildNodes
                 ' Reference comparison, so only this exact node is skipped.
-                If node IsNot thisNode Then Yield node
+                If Not Object.ReferenceEquals(node, thisNode) Then Yield node
             Next
         End Function
 
