@@ -70,6 +70,8 @@ Namespace Collections
 
 		Public Event Removed As RemovedEventHandler
 
+		Public Event Moved(ByVal sender As Object, ByVal e As PowerListMoveEventArgs(Of T))
+
 #End Region
 
 #Region " PROPRIÉTÉS PUBLIQUES "
@@ -256,6 +258,13 @@ Namespace Collections
 		Public Sub RemoveAt(ByVal index As Integer) Implements IList(Of T).RemoveAt
 
 			Me.Remove(Me.m_Elements(index))
+
+		End Sub
+
+		Public Sub FastClear()
+
+			' Empties the list at once, without Removing or Removed events.
+			Me.m_Elements.Clear()
 
 		End Sub
 
@@ -753,6 +762,8 @@ Namespace Collections
 				Me.m_Elements.Insert(newIndex, item)
 
 			End If
+
+			RaiseEvent Moved(Me, New PowerListMoveEventArgs(Of T)(currentIndex, Me.IndexOf(item), item))
 
 		End Sub
 

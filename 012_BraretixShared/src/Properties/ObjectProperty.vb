@@ -73,7 +73,7 @@ Namespace Properties
         End If
 
 
-        Dim readOnlyAttr2 As ComponentModel.ReadOnlyAttribute = CType(Me.GetAttribute(GetType(ComponentModel.ReadOnlyAttribute), True), ComponentModel.ReadOnlyAttribute)
+        Dim readOnlyAttr2 As System.ComponentModel.ReadOnlyAttribute = CType(Me.GetAttribute(GetType(System.ComponentModel.ReadOnlyAttribute), True), System.ComponentModel.ReadOnlyAttribute)
 
         If (readOnlyAttr2 IsNot Nothing AndAlso readOnlyAttr2.IsReadOnly) Then
           Return True
@@ -111,7 +111,7 @@ Namespace Properties
 
     Public Overridable ReadOnly Property DefaultValue() As Object
       Get
-        Dim defaultAttr As ComponentModel.DefaultValueAttribute = CType(Me.GetAttribute(GetType(ComponentModel.DefaultValueAttribute), True), ComponentModel.DefaultValueAttribute)
+        Dim defaultAttr As System.ComponentModel.DefaultValueAttribute = CType(Me.GetAttribute(GetType(System.ComponentModel.DefaultValueAttribute), True), System.ComponentModel.DefaultValueAttribute)
 
         If (defaultAttr IsNot Nothing) Then
           Return defaultAttr.Value
@@ -233,7 +233,7 @@ Namespace Properties
     ''' uses FastSetValue.
     ''' </summary>
     Public Sub ResetToDefault()
-      If (Me.HasAttribute(GetType(ComponentModel.DefaultValueAttribute), True)) Then
+      If (Me.HasAttribute(GetType(System.ComponentModel.DefaultValueAttribute), True)) Then
         ' We set the default value as defined by the explorer.
         Me.SetValue(Me.DefaultValue)
       End If
@@ -527,7 +527,7 @@ Namespace Properties
     ''' Nothing is stored as String.Empty and enums as Int32. Deserialize passes the stored value to
     ''' FastSetValue as it is, so a Nothing value comes back as String.Empty.
     ''' </summary>
-    Public Overridable Sub Serialize(ByVal info As Runtime.Serialization.SerializationInfo)
+    Public Overridable Sub Serialize(ByVal info As System.Runtime.Serialization.SerializationInfo)
       If (Me.Value Is Nothing) Then
         info.AddValue(Me.Name, String.Empty)
       ElseIf (Me.ValueType.IsEnum) Then
@@ -537,7 +537,7 @@ Namespace Properties
       End If
     End Sub
 
-    Public Overridable Sub Deserialize(ByVal info As Runtime.Serialization.SerializationInfo)
+    Public Overridable Sub Deserialize(ByVal info As System.Runtime.Serialization.SerializationInfo)
       Dim value As Object = Nothing
 
       If (Serialization.SerializationTools.TryGetElementInSerializationInfo(info, Me.Name, value)) Then
