@@ -1,0 +1,1145 @@
+' Stand-in for Infragistics.Win.UltraWinTree (the commercial Infragistics tree): the called members
+' only. The tree is a Windows Forms TreeView: it shows its nodes and raises the selection, expand and
+' label-edit events with the Infragistics argument types.
+Imports System.ComponentModel
+Imports Infragistics.Shared
+
+Namespace Infragistics.Win.UltraWinTree
+
+#Region "Enumerations"
+    Public Enum UltraTreeDisplayStyle
+        Standard
+        WindowsVista
+        Windows7
+        Office2007
+        Office2010
+    End Enum
+    Public Enum SelectType
+        [Default]
+        None
+        [Single]
+        Extended
+        SingleAutoDrag
+        ExtendedAutoDrag
+    End Enum
+    Public Enum ScrollBounds
+        None
+        ScrollToLastItem
+        ScrollToFill
+    End Enum
+    Public Enum SortType
+        [Default]
+        None
+        Ascending
+        Descending
+    End Enum
+    Public Enum NodeStyle
+        [Default]
+        Standard
+        CheckBox
+        CheckBoxTriState
+        OptionButton
+        Synchronized
+    End Enum
+    Public Enum ViewStyle
+        [Default]
+        Standard
+        OutlookExpress
+        Grid
+        FreeForm
+        MultiColumn
+        Office2007
+    End Enum
+    Public Enum AutoFitColumns
+        None
+        ResizeAllColumns
+        ExtendLastColumn
+    End Enum
+    Public Enum TipStyleNode
+        [Default]
+        Show
+        Hide
+    End Enum
+    Public Enum TabNavigation
+        [Default]
+        NextControl
+        NextCell
+        AdvanceUsingArrowKeys
+    End Enum
+    Public Enum ShowExpansionIndicator
+        [Default]
+        Always
+        CheckOnExpand
+        CheckOnDisplay
+        Never
+    End Enum
+    Public Enum HideExpansionIndicators
+        None
+        RootNodes
+        All
+    End Enum
+    Public Enum ExpandAllType
+        Always
+        OnlyNodesWithChildren
+    End Enum
+    Public Enum NodePosition
+        First
+        Previous
+        [Next]
+        Last
+    End Enum
+    Public Enum SelectionBehavior
+        [Default]
+        ReplaceSelection
+        AppendSelection
+        FullRow
+        FullRowSelect
+        ExtendedAcrossCollections
+    End Enum
+    Public Enum Scrollbar
+        [Default]
+        Show
+        ShowIfNeeded
+        Hide
+        Always
+        Both
+    End Enum
+    Public Enum NodeDoubleClickAction
+        [Default]
+        None
+        ToggleExpansion
+        ToggleCheckbox
+    End Enum
+    Public Enum HotTracking
+        [Default]
+        [True]
+        [False]
+    End Enum
+    Public Enum CellClickAction
+        [Default]
+        ActivateCell
+        EditCell
+        SelectNodeOnly
+    End Enum
+    Public Enum ShowLines
+        [Default]
+        [True]
+        [False]
+    End Enum
+#End Region
+
+#Region "Events"
+    Public Class NodeEventArgs
+        Inherits EventArgs
+        Public Sub New(node As UltraTreeNode)
+            Me.TreeNode = node
+        End Sub
+        Public ReadOnly Property TreeNode As UltraTreeNode
+    End Class
+    Public Delegate Sub AfterNodeChangedEventHandler(sender As Object, e As NodeEventArgs)
+
+    Public Class CancelableNodeEventArgs
+        Inherits CancelEventArgs
+        Public Sub New(node As UltraTreeNode)
+            Me.TreeNode = node
+        End Sub
+        Public ReadOnly Property TreeNode As UltraTreeNode
+    End Class
+    Public Delegate Sub BeforeNodeChangedEventHandler(sender As Object, e As CancelableNodeEventArgs)
+
+    Public Class SelectEventArgs
+        Inherits EventArgs
+        Public Sub New(newSelections As SelectedNodesCollection)
+            Me.NewSelections = newSelections
+        End Sub
+        Public ReadOnly Property NewSelections As SelectedNodesCollection
+    End Class
+    Public Delegate Sub AfterNodeSelectEventHandler(sender As Object, e As SelectEventArgs)
+
+    Public Class BeforeSelectEventArgs
+        Inherits CancelEventArgs
+        Public Sub New(newSelections As SelectedNodesCollection)
+            Me.NewSelections = newSelections
+        End Sub
+        Public ReadOnly Property NewSelections As SelectedNodesCollection
+    End Class
+    Public Delegate Sub BeforeNodeSelectEventHandler(sender As Object, e As BeforeSelectEventArgs)
+
+    Public Class BeforeCellEnterEditModeEventArgs
+        Inherits CancelEventArgs
+        Public Sub New(cell As UltraTreeNodeCell)
+            Me.Cell = cell
+        End Sub
+        Public ReadOnly Property Cell As UltraTreeNodeCell
+    End Class
+    Public Class BeforeCellExitEditModeEventArgs
+        Inherits CancelEventArgs
+        Public Sub New(cell As UltraTreeNodeCell)
+            Me.Cell = cell
+        End Sub
+        Public ReadOnly Property Cell As UltraTreeNodeCell
+    End Class
+    Public Class AfterCellExitEditModeEventArgs
+        Inherits EventArgs
+        Public Sub New(cell As UltraTreeNodeCell)
+            Me.Cell = cell
+        End Sub
+        Public ReadOnly Property Cell As UltraTreeNodeCell
+    End Class
+    Public Class AfterCellActivateEventArgs
+        Inherits EventArgs
+        Public Sub New(cell As UltraTreeNodeCell)
+            Me.Cell = cell
+        End Sub
+        Public ReadOnly Property Cell As UltraTreeNodeCell
+    End Class
+    Public Class SelectionDragStartEventArgs
+        Inherits EventArgs
+    End Class
+    Public Class CancelableNodeAddingEventArgs
+        Inherits CancelEventArgs
+        Public Sub New(node As UltraTreeNode)
+            Me.TreeNode = node
+        End Sub
+        Public ReadOnly Property TreeNode As UltraTreeNode
+    End Class
+    Public Class NodeRemovedEventArgs
+        Inherits EventArgs
+        Public Sub New(node As UltraTreeNode)
+            Me.TreeNode = node
+        End Sub
+        Public ReadOnly Property TreeNode As UltraTreeNode
+    End Class
+#End Region
+
+#Region "Settings"
+    ''' <summary>Settings of a tree, a level or a node (what is unset falls back to the tree's).</summary>
+    Public Class Override
+        Public Property LabelEdit As DefaultableBoolean
+        Public Property SelectionType As SelectType
+        Public Property Sort As SortType
+        Public Property SortComparer As IComparer
+        Public Property NodeStyle As NodeStyle
+        Public Property ShowExpansionIndicator As ShowExpansionIndicator
+        Public Property NodeDoubleClickAction As NodeDoubleClickAction
+        Public Property HotTracking As DefaultableBoolean
+        Public Property Multiline As DefaultableBoolean
+        Public Property CellClickAction As CellClickAction
+        Public Property TipStyleNode As TipStyleNode
+        Public Property ItemHeight As Integer
+        Public Property ShowColumns As DefaultableBoolean
+        Public Property NodeAppearance As AppearanceBase = New Appearance()
+        Public Property SelectedNodeAppearance As AppearanceBase = New Appearance()
+        Public Property ActiveNodeAppearance As AppearanceBase = New Appearance()
+        Public Property HotTrackingNodeAppearance As AppearanceBase = New Appearance()
+        Public Property ExpandedNodeAppearance As AppearanceBase = New Appearance()
+        Public Property NodeSpacingBefore As Integer
+        Public Property NodeSpacingAfter As Integer
+        Public Property BorderStyleNode As UIElementBorderStyle
+        Public Property ColumnSet As UltraTreeColumnSet
+        Public Property ExpansionIndicatorSize As Size
+        Public Property ImageSize As Size
+    End Class
+
+    Public Class OverrideCollection
+        Inherits List(Of Override)
+        Public Overloads Function Add() As Override
+            Dim o As New Override()
+            Add(o)
+            Return o
+        End Function
+        Default Public Overloads ReadOnly Property Item(level As Integer) As Override
+            Get
+                While Count <= level
+                    Add(New Override())
+                End While
+                Return MyBase.Item(level)
+            End Get
+        End Property
+    End Class
+
+    ''' <summary>The images a node shows left or right of its text.</summary>
+    Public Class ImagesCollection
+        Inherits System.Collections.ObjectModel.Collection(Of Object)
+        Friend Changed As Action
+        Public Overloads Sub AddRange(images As Object())
+            For Each i In images : Add(i) : Next
+        End Sub
+        Protected Overrides Sub InsertItem(index As Integer, item As Object)
+            MyBase.InsertItem(index, item)
+            Changed?.Invoke()
+        End Sub
+        Protected Overrides Sub RemoveItem(index As Integer)
+            MyBase.RemoveItem(index)
+            Changed?.Invoke()
+        End Sub
+        Protected Overrides Sub ClearItems()
+            MyBase.ClearItems()
+            Changed?.Invoke()
+        End Sub
+    End Class
+
+    Public Class UltraTreeNodeColumn
+        Inherits KeyedSubObjectBase
+        Public Sub New()
+        End Sub
+        Public Sub New(key As String)
+            Me.Key = key
+        End Sub
+        Public Property Text As String
+        Public Property DataType As Type = GetType(String)
+        Public Property AllowCellEdit As Integer
+        Public Property Visible As Boolean = True
+        Public Property Width As Integer = 100
+        Public Property LayoutInfo As New ColumnLayoutInfo()
+        Public Property CellAppearance As AppearanceBase = New Appearance()
+        Public Property HeaderAppearance As AppearanceBase = New Appearance()
+        Public Property EditorComponent As Object
+        Public Property EditorControl As Control
+        Public Property ValueList As IValueList
+        Public Property Editor As EmbeddableEditorBase
+        Public Property ButtonDisplayStyle As ButtonDisplayStyle
+        Public Property SortType As SortType
+        Public Property AutoSizeMode As Integer
+    End Class
+
+    Public Class ColumnLayoutInfo
+        Public Property OriginX As Integer
+        Public Property OriginY As Integer
+        Public Property SpanX As Integer
+        Public Property SpanY As Integer
+        Public Property PreferredCellSize As Size
+        Public Property PreferredLabelSize As Size
+        Public Property MinimumCellSize As Size
+    End Class
+
+    Public Class ColumnsCollection
+        Inherits KeyedSubObjectsCollectionBase(Of UltraTreeNodeColumn)
+        Public Overloads Function Add(key As String) As UltraTreeNodeColumn
+            Dim c As New UltraTreeNodeColumn(key) With {.Text = key}
+            Add(c)
+            Return c
+        End Function
+    End Class
+
+    Public Class UltraTreeColumnSet
+        Inherits KeyedSubObjectBase
+        Public Sub New()
+        End Sub
+        Public Sub New(key As String)
+            Me.Key = key
+        End Sub
+        Public ReadOnly Property Columns As New ColumnsCollection()
+        Public Property AllowCellEdit As Integer
+        Public Property LabelPosition As Integer
+        Public Property NodeTextColumn As UltraTreeNodeColumn
+        Public Property ColumnAutoSizeMode As Integer
+        Public Property CellWrapText As DefaultableBoolean
+    End Class
+
+    Public Class ColumnSetsCollection
+        Inherits KeyedSubObjectsCollectionBase(Of UltraTreeColumnSet)
+        Public Overloads Function Add(key As String) As UltraTreeColumnSet
+            Dim c As New UltraTreeColumnSet(key)
+            Add(c)
+            Return c
+        End Function
+    End Class
+
+    Public Class ColumnSettings
+        Public Property RootColumnSet As New UltraTreeColumnSet("Root")
+        Public ReadOnly Property ColumnSets As New ColumnSetsCollection()
+        Public Property AutoGenerateColumnSets As Boolean = True
+        Public Property AutoFitColumns As AutoFitColumns
+        Public Property TabNavigation As TabNavigation
+        Public Property HeaderStyle As HeaderStyle
+        Public Property ColumnHeaderAppearance As AppearanceBase = New Appearance()
+    End Class
+
+    ''' <summary>A cell of a node in a multi-column tree: the value of one column.</summary>
+    Public Class UltraTreeNodeCell
+        Public Sub New(node As UltraTreeNode, column As UltraTreeNodeColumn)
+            Me.Node = node
+            Me.Column = column
+        End Sub
+        Public ReadOnly Property Node As UltraTreeNode
+        Public ReadOnly Property Column As UltraTreeNodeColumn
+        Public Property Value As Object
+        Public Property Text As String
+            Get
+                Return If(Value Is Nothing, String.Empty, Value.ToString())
+            End Get
+            Set(value As String)
+                Me.Value = value
+            End Set
+        End Property
+        Public Property Appearance As AppearanceBase = New Appearance()
+        Public Property AllowEdit As Integer
+        Public Property EditorComponent As Object
+        Public Property ValueList As IValueList
+        Public Property Editor As EmbeddableEditorBase
+        Public ReadOnly Property IsInEditMode As Boolean
+        Public Property Tag As Object
+        Public Function EnterEditMode() As Boolean
+            Return False
+        End Function
+    End Class
+
+    Public Class CellsCollection
+        Private ReadOnly m_Node As UltraTreeNode
+        Private ReadOnly m_Cells As New Dictionary(Of String, UltraTreeNodeCell)(StringComparer.OrdinalIgnoreCase)
+        Friend Sub New(node As UltraTreeNode)
+            m_Node = node
+        End Sub
+        Default Public ReadOnly Property Item(key As String) As UltraTreeNodeCell
+            Get
+                Dim c As UltraTreeNodeCell = Nothing
+                If Not m_Cells.TryGetValue(key, c) Then
+                    c = New UltraTreeNodeCell(m_Node, New UltraTreeNodeColumn(key))
+                    m_Cells(key) = c
+                End If
+                Return c
+            End Get
+        End Property
+        Default Public ReadOnly Property Item(column As UltraTreeNodeColumn) As UltraTreeNodeCell
+            Get
+                Return Item(column.Key)
+            End Get
+        End Property
+        Public ReadOnly Property Count As Integer
+            Get
+                Return m_Cells.Count
+            End Get
+        End Property
+    End Class
+#End Region
+
+#Region "Nodes"
+    ''' <summary>A node of an UltraTree (a Windows Forms tree node with a key and Infragistics members).</summary>
+    Public Class UltraTreeNode
+        Inherits System.Windows.Forms.TreeNode
+        Implements ISelectableItem
+
+        Private ReadOnly m_Nodes As TreeNodesCollection
+        Private m_Visible As Boolean = True
+        Private m_Enabled As Boolean = True
+
+        Public Sub New()
+            m_Nodes = New TreeNodesCollection(Me)
+            LeftImages.Changed = AddressOf UpdateImage
+            Cells = New CellsCollection(Me)
+        End Sub
+        Public Sub New(key As String)
+            Me.New()
+            Me.Key = key
+        End Sub
+        Public Sub New(key As String, text As String)
+            Me.New(key)
+            Me.Text = text
+        End Sub
+
+        Public Property Key As String
+            Get
+                Return Name
+            End Get
+            Set(value As String)
+                Name = value
+            End Set
+        End Property
+        Public Shadows ReadOnly Property Nodes As TreeNodesCollection
+            Get
+                Return m_Nodes
+            End Get
+        End Property
+        Public Shadows ReadOnly Property Parent As UltraTreeNode
+            Get
+                Return TryCast(MyBase.Parent, UltraTreeNode)
+            End Get
+        End Property
+        Public ReadOnly Property Control As UltraTree
+            Get
+                Return TryCast(TreeView, UltraTree)
+            End Get
+        End Property
+        Public ReadOnly Property ParentNodesCollection As TreeNodesCollection
+            Get
+                If Parent IsNot Nothing Then Return Parent.Nodes
+                If Control IsNot Nothing Then Return Control.Nodes
+                Return Nothing
+            End Get
+        End Property
+        Public ReadOnly Property HasNodes As Boolean
+            Get
+                Return MyBase.Nodes.Count > 0
+            End Get
+        End Property
+        Public ReadOnly Property Override As New Override()
+        Public ReadOnly Property LeftImages As New ImagesCollection()
+        Public ReadOnly Property RightImages As New ImagesCollection()
+        Public ReadOnly Property Cells As CellsCollection
+        Public Property Appearance As AppearanceBase = New Appearance()
+        Public Property ExpandedAppearance As AppearanceBase = New Appearance()
+        Public Property DataKey As Object
+        Public Property ListObject As Object
+        Public Property ToolTipTextResolved As String
+        Public Property AllowDrop As Boolean = True
+
+        Public Property Visible As Boolean
+            Get
+                Return m_Visible
+            End Get
+            Set(value As Boolean)
+                m_Visible = value
+                ForeColor = If(value, Color.Empty, SystemColors.GrayText)
+            End Set
+        End Property
+        Public Property Enabled As Boolean
+            Get
+                Return m_Enabled
+            End Get
+            Set(value As Boolean)
+                m_Enabled = value
+                ForeColor = If(value, Color.Empty, SystemColors.GrayText)
+            End Set
+        End Property
+
+        Public Property Expanded As Boolean
+            Get
+                Return IsExpanded
+            End Get
+            Set(value As Boolean)
+                If value Then Expand() Else Collapse()
+            End Set
+        End Property
+
+        Public Property Selected As Boolean
+            Get
+                Return Control IsNot Nothing AndAlso Control.SelectedNodes.Contains(Me)
+            End Get
+            Set(value As Boolean)
+                Dim t = Control
+                If t Is Nothing Then Return
+                If value Then
+                    If Not t.SelectedNodes.Contains(Me) Then t.SelectedNodes.Add(Me)
+                    t.SelectFromCode(Me)
+                Else
+                    t.SelectedNodes.Remove(Me)
+                End If
+            End Set
+        End Property
+
+        Public Property CheckedState As CheckState
+            Get
+                Return If(Checked, CheckState.Checked, CheckState.Unchecked)
+            End Get
+            Set(value As CheckState)
+                Checked = value = CheckState.Checked
+            End Set
+        End Property
+
+        Public ReadOnly Property IsInView As Boolean
+            Get
+                Return IsVisible
+            End Get
+        End Property
+
+        Public Sub BringIntoView()
+            EnsureVisible()
+        End Sub
+
+        Public Sub BringIntoView(scrollToTop As Boolean)
+            EnsureVisible()
+        End Sub
+
+        Public Shadows Sub ExpandAll()
+            MyBase.ExpandAll()
+        End Sub
+
+        Public Shadows Sub ExpandAll(type As ExpandAllType)
+            MyBase.ExpandAll()
+        End Sub
+
+        Public Sub CollapseAll()
+            Collapse(False)
+        End Sub
+
+        Public Shadows Sub EndEdit(cancel As Boolean)
+            MyBase.EndEdit(cancel)
+        End Sub
+
+        Public Function GetSibling(position As NodePosition) As UltraTreeNode
+            Select Case position
+                Case NodePosition.Previous : Return TryCast(PrevNode, UltraTreeNode)
+                Case NodePosition.Next : Return TryCast(NextNode, UltraTreeNode)
+                Case NodePosition.First
+                    Dim c = ParentNodesCollection
+                    Return If(c Is Nothing OrElse c.Count = 0, Nothing, c(0))
+                Case Else
+                    Dim c = ParentNodesCollection
+                    Return If(c Is Nothing OrElse c.Count = 0, Nothing, c(c.Count - 1))
+            End Select
+        End Function
+
+        Public Function NextVisibleNode() As UltraTreeNode
+            Return TryCast(MyBase.NextVisibleNode, UltraTreeNode)
+        End Function
+
+        Public Function PrevVisibleNode() As UltraTreeNode
+            Return TryCast(MyBase.PrevVisibleNode, UltraTreeNode)
+        End Function
+
+        Public Function IsAncestorOf(node As UltraTreeNode) As Boolean
+            Dim p = If(node Is Nothing, Nothing, node.Parent)
+            While p IsNot Nothing
+                If p Is Me Then Return True
+                p = p.Parent
+            End While
+            Return False
+        End Function
+
+        Public Function GetChildElement() As UIElement
+            Return Nothing
+        End Function
+
+        ''' <summary>Shows the first left image through the tree's image list.</summary>
+        Friend Sub UpdateImage()
+            Dim t = Control
+            If t Is Nothing Then Return
+            Dim img As Image = Nothing
+            If LeftImages.Count > 0 Then img = t.ResolveImage(LeftImages(0))
+            If img Is Nothing Then img = t.ResolveImage(Appearance.Image)
+            If img Is Nothing Then
+                ImageKey = t.BlankImageKey
+                SelectedImageKey = t.BlankImageKey
+                Return
+            End If
+            Dim key = t.ImageKeyOf(img)
+            ImageKey = key
+            SelectedImageKey = key
+        End Sub
+
+        Friend Sub Attached()
+            UpdateImage()
+            For Each n In Nodes : n.Attached() : Next
+        End Sub
+    End Class
+
+    ''' <summary>The child nodes of a tree or a node.</summary>
+    Public Class TreeNodesCollection
+        Implements IEnumerable(Of UltraTreeNode)
+        Private ReadOnly m_ParentNode As UltraTreeNode
+        Private ReadOnly m_Tree As UltraTree
+
+        Friend Sub New(parent As UltraTreeNode)
+            m_ParentNode = parent
+        End Sub
+        Friend Sub New(tree As UltraTree)
+            m_Tree = tree
+        End Sub
+
+        Private ReadOnly Property Inner As TreeNodeCollection
+            Get
+                If m_ParentNode IsNot Nothing Then Return DirectCast(m_ParentNode, TreeNode).Nodes
+                Return DirectCast(m_Tree, TreeView).Nodes
+            End Get
+        End Property
+
+        Public ReadOnly Property ParentNode As UltraTreeNode
+            Get
+                Return m_ParentNode
+            End Get
+        End Property
+        Public Property Override As New Override()
+        Public ReadOnly Property Count As Integer
+            Get
+                Return Inner.Count
+            End Get
+        End Property
+        Default Public ReadOnly Property Item(index As Integer) As UltraTreeNode
+            Get
+                Return DirectCast(Inner(index), UltraTreeNode)
+            End Get
+        End Property
+        Default Public ReadOnly Property Item(key As String) As UltraTreeNode
+            Get
+                Dim i = Inner.IndexOfKey(key)
+                If i < 0 Then Throw New ArgumentException("Key not found: " & key)
+                Return DirectCast(Inner(i), UltraTreeNode)
+            End Get
+        End Property
+        Public ReadOnly Property All As Object()
+            Get
+                Return Me.Cast(Of Object).ToArray()
+            End Get
+        End Property
+
+        Private ReadOnly Property Tree As UltraTree
+            Get
+                If m_Tree IsNot Nothing Then Return m_Tree
+                Return m_ParentNode.Control
+            End Get
+        End Property
+
+        Public Function Add() As UltraTreeNode
+            Return Add(New UltraTreeNode())
+        End Function
+        Public Function Add(key As String) As UltraTreeNode
+            Return Add(New UltraTreeNode(key))
+        End Function
+        Public Function Add(key As String, text As String) As UltraTreeNode
+            Return Add(New UltraTreeNode(key, text))
+        End Function
+        Public Function Add(node As UltraTreeNode) As UltraTreeNode
+            Insert(Count, node)
+            Return node
+        End Function
+        Public Sub AddRange(nodes As UltraTreeNode())
+            For Each n In nodes : Add(n) : Next
+        End Sub
+        Public Sub Insert(index As Integer, node As UltraTreeNode)
+            Dim t = Tree
+            If t IsNot Nothing AndAlso Not t.OnNodeAdding(node) Then Return
+            Inner.Insert(index, node)
+            node.Attached()
+            If t IsNot Nothing Then t.OnNodeAdded(node)
+        End Sub
+        Public Function Insert(index As Integer, key As String, text As String) As UltraTreeNode
+            Dim n As New UltraTreeNode(key, text)
+            Insert(index, n)
+            Return n
+        End Function
+        Public Sub Remove(node As UltraTreeNode)
+            Dim t = Tree
+            If t IsNot Nothing Then t.SelectedNodes.Remove(node)
+            Inner.Remove(node)
+            If t IsNot Nothing Then t.OnNodeRemoved(node)
+        End Sub
+        Public Sub RemoveAt(index As Integer)
+            Remove(Item(index))
+        End Sub
+        Public Sub Clear()
+            Dim t = Tree
+            If t IsNot Nothing Then t.SelectedNodes.Clear()
+            Inner.Clear()
+        End Sub
+        Public Function IndexOf(node As UltraTreeNode) As Integer
+            Return Inner.IndexOf(node)
+        End Function
+        Public Function IndexOf(key As String) As Integer
+            Return Inner.IndexOfKey(key)
+        End Function
+        Public Function Exists(key As String) As Boolean
+            Return Inner.IndexOfKey(key) >= 0
+        End Function
+        Public Function Contains(node As UltraTreeNode) As Boolean
+            Return Inner.Contains(node)
+        End Function
+        Public Sub SortAll()
+        End Sub
+        Public Function GetEnumerator() As IEnumerator(Of UltraTreeNode) Implements IEnumerable(Of UltraTreeNode).GetEnumerator
+            Return Inner.Cast(Of UltraTreeNode)().ToList().GetEnumerator()
+        End Function
+        Private Function GetEnumerator1() As IEnumerator Implements IEnumerable.GetEnumerator
+            Return GetEnumerator()
+        End Function
+    End Class
+
+    Public Class SelectedNodesCollection
+        Inherits List(Of UltraTreeNode)
+        Public Sub New()
+        End Sub
+        Public Sub New(nodes As IEnumerable(Of UltraTreeNode))
+            MyBase.New(nodes)
+        End Sub
+        Public ReadOnly Property All As Object()
+            Get
+                Return Me.Cast(Of Object).ToArray()
+            End Get
+        End Property
+        Public Sub SortByPosition()
+        End Sub
+    End Class
+
+    Public Class NodeEnumerator
+        Implements IEnumerator(Of UltraTreeNode)
+        Private ReadOnly m_All As List(Of UltraTreeNode)
+        Private m_Index As Integer = -1
+        Public Sub New(nodes As TreeNodesCollection)
+            m_All = New List(Of UltraTreeNode)
+            Dim add As Action(Of TreeNodesCollection) = Nothing
+            add = Sub(c)
+                      For Each n In c
+                          m_All.Add(n)
+                          add(n.Nodes)
+                      Next
+                  End Sub
+            add(nodes)
+        End Sub
+        Public ReadOnly Property Current As UltraTreeNode Implements IEnumerator(Of UltraTreeNode).Current
+            Get
+                Return m_All(m_Index)
+            End Get
+        End Property
+        Private ReadOnly Property Current1 As Object Implements IEnumerator.Current
+            Get
+                Return Current
+            End Get
+        End Property
+        Public Function MoveNext() As Boolean Implements IEnumerator.MoveNext
+            m_Index += 1
+            Return m_Index < m_All.Count
+        End Function
+        Public Sub Reset() Implements IEnumerator.Reset
+            m_Index = -1
+        End Sub
+        Public Sub Dispose() Implements IDisposable.Dispose
+        End Sub
+    End Class
+#End Region
+
+#Region "UI elements"
+    Public Class TreeNodeUIElement
+        Inherits UIElement
+        Public Sub New(parent As UIElement, node As UltraTreeNode)
+            MyBase.New(parent)
+            Me.Node = node
+        End Sub
+        Public ReadOnly Property Node As UltraTreeNode
+    End Class
+    Public Class ColumnHeaderAreaUIElement
+        Inherits UIElement
+        Public Sub New(parent As UIElement, node As UltraTreeNode)
+            MyBase.New(parent)
+            Me.Node = node
+        End Sub
+        Public ReadOnly Property Node As UltraTreeNode
+    End Class
+    Public Class PreNodeAreaUIElement
+        Inherits UIElement
+        Public Sub New(parent As UIElement)
+            MyBase.New(parent)
+        End Sub
+    End Class
+    Public Class NonSelectablePreNodeAreaUIElement
+        Inherits PreNodeAreaUIElement
+        Public Sub New(parent As UIElement)
+            MyBase.New(parent)
+        End Sub
+    End Class
+    Public Class ExpansionIndicatorUIElement
+        Inherits UIElement
+        Public Sub New(parent As UIElement)
+            MyBase.New(parent)
+        End Sub
+    End Class
+    Public Class NodeTextUIElement
+        Inherits UIElement
+        Public Sub New(parent As UIElement)
+            MyBase.New(parent)
+        End Sub
+    End Class
+#End Region
+
+#Region "The tree"
+    ''' <summary>A tree of UltraTreeNodes on a Windows Forms TreeView.</summary>
+    Public Class UltraTree
+        Inherits TreeView
+        Implements ISupportInitialize
+
+        Private ReadOnly m_Nodes As TreeNodesCollection
+        Private ReadOnly m_Images As New ImageList() With {.ColorDepth = ColorDepth.Depth32Bit}
+        Private ReadOnly m_ImageKeys As New Dictionary(Of Image, String)
+        Private m_Selecting As Boolean
+        Friend Const BlankKey As String = "__blank"
+
+        Public Sub New()
+            m_Nodes = New TreeNodesCollection(Me)
+            HideSelection = False
+            m_Images.Images.Add(BlankKey, New Bitmap(16, 16))
+            ImageList = m_Images
+            ImageKey = BlankKey
+            SelectedImageKey = BlankKey
+        End Sub
+
+        Public Shadows ReadOnly Property Nodes As TreeNodesCollection
+            Get
+                Return m_Nodes
+            End Get
+        End Property
+        Public ReadOnly Property SelectedNodes As New SelectedNodesCollection()
+        Public ReadOnly Property Override As New Override()
+        Public ReadOnly Property NodeLevelOverrides As New OverrideCollection()
+        Public ReadOnly Property ColumnSettings As New ColumnSettings()
+        Public Property DisplayStyle As UltraTreeDisplayStyle
+        Public Property ViewStyle As ViewStyle
+        Public Property ScrollBounds As ScrollBounds
+        Public Property HideExpansionIndicators As HideExpansionIndicators
+        Public Property Appearance As AppearanceBase = New Appearance()
+        Public Property Appearances As New AppearancesCollection()
+        Public Property ImageTransparentColor As Color
+        Public Property ImageList As ImageList
+            Get
+                Return MyBase.ImageList
+            End Get
+            Set(value As ImageList)
+                If value Is Nothing Then value = m_Images
+                If value IsNot m_Images Then
+                    For Each k As String In value.Images.Keys
+                        If Not m_Images.Images.ContainsKey(k) AndAlso k <> "" Then m_Images.Images.Add(k, value.Images(k))
+                    Next
+                    m_SourceImages = value
+                End If
+                MyBase.ImageList = m_Images
+            End Set
+        End Property
+        Private m_SourceImages As ImageList
+        Public Property NodeConnectorColor As Color
+        Public Property NodeConnectorStyle As Integer
+        Public Property UseAppStyling As Boolean
+        Public Property UseOsThemes As DefaultableBoolean
+        Public Property UseFlatMode As DefaultableBoolean
+        Public Property UseHotTracking As DefaultableBoolean
+        Public Property ExpansionIndicatorColor As Color
+        Public Property Indent As Integer
+            Get
+                Return MyBase.Indent
+            End Get
+            Set(value As Integer)
+                If value > 0 Then MyBase.Indent = value
+            End Set
+        End Property
+        Public ReadOnly Property IndentResolved As Integer
+            Get
+                Return MyBase.Indent
+            End Get
+        End Property
+        Public Property LeftImagesSize As Size
+        Public Property RightImagesSize As Size
+        Public Property ScrollBarLook As Object
+        Public Property Scrollbars As Scrollbar
+        Public Property CreationFilter As IUIElementCreationFilter
+        Public Property DrawFilter As IUIElementDrawFilter
+        Public Property SynchronizedCheckedState As Boolean
+        Public Property AllowAutoDragScrolling As Boolean = True
+        Public Property AutoDragExpandDelay As Integer
+        Public Property ExpansionIndicatorSize As Size
+        Public Property NodeLevelOverridesResolved As Boolean
+        Public Property TextRenderingMode As TextRenderingMode
+        Public Property ExpansionIndicatorImageCollapsed As Image
+        Public Property ExpansionIndicatorImageExpanded As Image
+        Public Property UIElement As UIElement = New UIElement()
+
+        Public Property ActiveNode As UltraTreeNode
+            Get
+                Return TryCast(SelectedNode, UltraTreeNode)
+            End Get
+            Set(value As UltraTreeNode)
+                m_Selecting = True
+                Try
+                    SelectedNode = value
+                Finally
+                    m_Selecting = False
+                End Try
+            End Set
+        End Property
+
+        Public Property TopNode As UltraTreeNode
+            Get
+                Return TryCast(MyBase.TopNode, UltraTreeNode)
+            End Get
+            Set(value As UltraTreeNode)
+                MyBase.TopNode = value
+            End Set
+        End Property
+
+        Public Shadows Event AfterSelect As AfterNodeSelectEventHandler
+        Public Shadows Event BeforeSelect As BeforeNodeSelectEventHandler
+        Public Shadows Event AfterExpand As AfterNodeChangedEventHandler
+        Public Shadows Event BeforeExpand As BeforeNodeChangedEventHandler
+        Public Shadows Event AfterCollapse As AfterNodeChangedEventHandler
+        Public Shadows Event BeforeCollapse As BeforeNodeChangedEventHandler
+        Public Shadows Event AfterLabelEdit As AfterNodeChangedEventHandler
+        Public Shadows Event BeforeLabelEdit As BeforeNodeChangedEventHandler
+        Public Event AfterActivate As AfterNodeChangedEventHandler
+        Public Event AfterCheck As AfterNodeChangedEventHandler
+        Public Event NodeAdded As AfterNodeChangedEventHandler
+        Public Event NodeAdding As EventHandler(Of CancelableNodeAddingEventArgs)
+        Public Event NodeRemoved As EventHandler(Of NodeRemovedEventArgs)
+        Public Event SelectionDragStart As EventHandler
+        Public Event MouseEnterElement As EventHandler(Of UIElementEventArgs)
+        Public Event MouseLeaveElement As EventHandler(Of UIElementEventArgs)
+        Public Event BeforeCellEnterEditMode As EventHandler(Of BeforeCellEnterEditModeEventArgs)
+        Public Event BeforeCellExitEditMode As EventHandler(Of BeforeCellExitEditModeEventArgs)
+        Public Event AfterCellExitEditMode As EventHandler(Of AfterCellExitEditModeEventArgs)
+        Public Event AfterCellActivate As EventHandler(Of AfterCellActivateEventArgs)
+        Public Event BatchUpdateStarted As EventHandler
+        Public Event BatchUpdateFinished As EventHandler
+        Public Shadows Event PropertyChanged As EventHandler(Of PropertyChangedEventArgs)
+
+        Friend ReadOnly Property BlankImageKey As String
+            Get
+                Return BlankKey
+            End Get
+        End Property
+
+        Friend Function ResolveImage(value As Object) As Image
+            If TypeOf value Is Image Then Return DirectCast(value, Image)
+            Dim source = If(m_SourceImages, m_Images)
+            If TypeOf value Is Integer AndAlso CInt(value) >= 0 AndAlso CInt(value) < source.Images.Count Then Return source.Images(CInt(value))
+            If TypeOf value Is String AndAlso source.Images.ContainsKey(CStr(value)) Then Return source.Images(CStr(value))
+            Return Nothing
+        End Function
+
+        Friend Function ImageKeyOf(img As Image) As String
+            Dim key As String = Nothing
+            If Not m_ImageKeys.TryGetValue(img, key) Then
+                key = "img" & m_ImageKeys.Count
+                m_ImageKeys(img) = key
+                m_Images.Images.Add(key, img)
+            End If
+            Return key
+        End Function
+
+        Public Function GetNodeFromPoint(point As Point) As UltraTreeNode
+            Return TryCast(GetNodeAt(point), UltraTreeNode)
+        End Function
+
+        Public Function GetNodeFromPoint(x As Integer, y As Integer) As UltraTreeNode
+            Return TryCast(GetNodeAt(x, y), UltraTreeNode)
+        End Function
+
+        Public Function GetNodeByKey(key As String) As UltraTreeNode
+            Dim found = MyBase.Nodes.Find(key, True)
+            Return If(found.Length = 0, Nothing, TryCast(found(0), UltraTreeNode))
+        End Function
+
+        Public Sub BeginInit() Implements ISupportInitialize.BeginInit
+        End Sub
+
+        Public Sub EndInit() Implements ISupportInitialize.EndInit
+            ApplyOverride()
+        End Sub
+
+        Private Sub ApplyOverride()
+            LabelEdit = Override.LabelEdit = DefaultableBoolean.True
+            CheckBoxes = Override.NodeStyle = NodeStyle.CheckBox OrElse Override.NodeStyle = NodeStyle.CheckBoxTriState
+            If Override.Sort = SortType.Ascending Then Sorted = True
+        End Sub
+
+        Protected Overrides Sub OnHandleCreated(e As EventArgs)
+            ApplyOverride()
+            MyBase.OnHandleCreated(e)
+        End Sub
+
+        Friend Function OnNodeAdding(node As UltraTreeNode) As Boolean
+            Dim e As New CancelableNodeAddingEventArgs(node)
+            RaiseEvent NodeAdding(Me, e)
+            Return Not e.Cancel
+        End Function
+
+        Friend Sub OnNodeAdded(node As UltraTreeNode)
+            RaiseEvent NodeAdded(Me, New NodeEventArgs(node))
+        End Sub
+
+        Friend Sub OnNodeRemoved(node As UltraTreeNode)
+            RaiseEvent NodeRemoved(Me, New NodeRemovedEventArgs(node))
+        End Sub
+
+        Friend Sub SelectFromCode(node As UltraTreeNode)
+            m_Selecting = True
+            Try
+                SelectedNode = node
+            Finally
+                m_Selecting = False
+            End Try
+        End Sub
+
+        Protected Overrides Sub OnBeforeSelect(e As TreeViewCancelEventArgs)
+            MyBase.OnBeforeSelect(e)
+            Dim node = TryCast(e.Node, UltraTreeNode)
+            If m_Selecting OrElse node Is Nothing Then Return
+            Dim args As New BeforeSelectEventArgs(New SelectedNodesCollection({node}))
+            RaiseEvent BeforeSelect(Me, args)
+            e.Cancel = args.Cancel
+        End Sub
+
+        Protected Overrides Sub OnAfterSelect(e As TreeViewEventArgs)
+            MyBase.OnAfterSelect(e)
+            Dim node = TryCast(e.Node, UltraTreeNode)
+            If node Is Nothing Then Return
+            If Not m_Selecting Then
+                SelectedNodes.Clear()
+                SelectedNodes.Add(node)
+            End If
+            RaiseEvent AfterActivate(Me, New NodeEventArgs(node))
+            RaiseEvent AfterSelect(Me, New SelectEventArgs(SelectedNodes))
+        End Sub
+
+        Protected Overrides Sub OnBeforeExpand(e As TreeViewCancelEventArgs)
+            MyBase.OnBeforeExpand(e)
+            Dim args As New CancelableNodeEventArgs(TryCast(e.Node, UltraTreeNode))
+            RaiseEvent BeforeExpand(Me, args)
+            e.Cancel = args.Cancel
+        End Sub
+
+        Protected Overrides Sub OnAfterExpand(e As TreeViewEventArgs)
+            MyBase.OnAfterExpand(e)
+            RaiseEvent AfterExpand(Me, New NodeEventArgs(TryCast(e.Node, UltraTreeNode)))
+        End Sub
+
+        Protected Overrides Sub OnBeforeCollapse(e As TreeViewCancelEventArgs)
+            MyBase.OnBeforeCollapse(e)
+            Dim args As New CancelableNodeEventArgs(TryCast(e.Node, UltraTreeNode))
+            RaiseEvent BeforeCollapse(Me, args)
+            e.Cancel = args.Cancel
+        End Sub
+
+        Protected Overrides Sub OnAfterCollapse(e As TreeViewEventArgs)
+            MyBase.OnAfterCollapse(e)
+            RaiseEvent AfterCollapse(Me, New NodeEventArgs(TryCast(e.Node, UltraTreeNode)))
+        End Sub
+
+        Protected Overrides Sub OnBeforeLabelEdit(e As NodeLabelEditEventArgs)
+            MyBase.OnBeforeLabelEdit(e)
+            Dim args As New CancelableNodeEventArgs(TryCast(e.Node, UltraTreeNode))
+            RaiseEvent BeforeLabelEdit(Me, args)
+            e.CancelEdit = args.Cancel
+        End Sub
+
+        ''' <summary>Sets the edited text on the node before raising AfterLabelEdit, as the Infragistics tree does.</summary>
+        Protected Overrides Sub OnAfterLabelEdit(e As NodeLabelEditEventArgs)
+            MyBase.OnAfterLabelEdit(e)
+            If e.CancelEdit OrElse e.Label Is Nothing Then Return
+            e.CancelEdit = True
+            e.Node.Text = e.Label
+            RaiseEvent AfterLabelEdit(Me, New NodeEventArgs(TryCast(e.Node, UltraTreeNode)))
+        End Sub
+
+        Protected Overrides Sub OnAfterCheck(e As TreeViewEventArgs)
+            MyBase.OnAfterCheck(e)
+            RaiseEvent AfterCheck(Me, New NodeEventArgs(TryCast(e.Node, UltraTreeNode)))
+        End Sub
+
+        Protected Overrides Sub OnItemDrag(e As ItemDragEventArgs)
+            MyBase.OnItemDrag(e)
+            RaiseEvent SelectionDragStart(Me, EventArgs.Empty)
+        End Sub
+
+        Public Sub PerformAction(action As UltraTreeAction, shift As Boolean, ctrl As Boolean)
+            Select Case action
+                Case UltraTreeAction.EnterEditMode
+                    If SelectedNode IsNot Nothing Then SelectedNode.BeginEdit()
+                Case UltraTreeAction.ExitEditMode
+                    If SelectedNode IsNot Nothing Then SelectedNode.EndEdit(False)
+            End Select
+        End Sub
+    End Class
+
+    Public Enum UltraTreeAction
+        EnterEditMode
+        ExitEditMode
+        ToggleExpansion
+    End Enum
+#End Region
+
+End Namespace
