@@ -392,9 +392,19 @@ Namespace Infragistics.Win
         Public Function ValueListItemFromValue(value As Object) As ValueListItem
             Return Me.FirstOrDefault(Function(i) Object.Equals(i.DataValue, value))
         End Function
+        Friend Changed As Action
         Protected Overrides Sub InsertItem(index As Integer, item As ValueListItem)
             MyBase.InsertItem(index, item)
             For n = 0 To Count - 1 : Me(n).Index = n : Next
+            Changed?.Invoke()
+        End Sub
+        Protected Overrides Sub RemoveItem(index As Integer)
+            MyBase.RemoveItem(index)
+            Changed?.Invoke()
+        End Sub
+        Protected Overrides Sub ClearItems()
+            MyBase.ClearItems()
+            Changed?.Invoke()
         End Sub
     End Class
 
