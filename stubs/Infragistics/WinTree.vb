@@ -171,6 +171,16 @@ Namespace Infragistics.Win.UltraWinTree
             Me.Cell = cell
         End Sub
         Public ReadOnly Property Cell As UltraTreeNodeCell
+        Public ReadOnly Property Node As UltraTreeNode
+            Get
+                Return Cell.Node
+            End Get
+        End Property
+        Public ReadOnly Property Column As UltraTreeNodeColumn
+            Get
+                Return Cell.Column
+            End Get
+        End Property
     End Class
     Public Class BeforeCellExitEditModeEventArgs
         Inherits CancelEventArgs
@@ -185,6 +195,11 @@ Namespace Infragistics.Win.UltraWinTree
             Me.Cell = cell
         End Sub
         Public ReadOnly Property Cell As UltraTreeNodeCell
+        Public ReadOnly Property Node As UltraTreeNode
+            Get
+                Return Cell.Node
+            End Get
+        End Property
     End Class
     Public Class AfterCellActivateEventArgs
         Inherits EventArgs
@@ -239,6 +254,8 @@ Namespace Infragistics.Win.UltraWinTree
         Public Property ColumnSet As UltraTreeColumnSet
         Public Property ExpansionIndicatorSize As Size
         Public Property ImageSize As Size
+        Public Property ColumnSetIndex As Integer = -1
+        Public Property AllowDelete As DefaultableBoolean
     End Class
 
     Public Class OverrideCollection
@@ -301,6 +318,10 @@ Namespace Infragistics.Win.UltraWinTree
         Public Property ButtonDisplayStyle As ButtonDisplayStyle
         Public Property SortType As SortType
         Public Property AutoSizeMode As Integer
+        Public Property CanShowExpansionIndicator As DefaultableBoolean
+        Public Property TipStyleCell As Integer
+        Public Sub PerformAutoResize()
+        End Sub
     End Class
 
     Public Class ColumnLayoutInfo
@@ -311,6 +332,9 @@ Namespace Infragistics.Win.UltraWinTree
         Public Property PreferredCellSize As Size
         Public Property PreferredLabelSize As Size
         Public Property MinimumCellSize As Size
+        Public Sub ResetMinimumCellSize()
+            MinimumCellSize = Size.Empty
+        End Sub
     End Class
 
     Public Class ColumnsCollection
@@ -335,6 +359,8 @@ Namespace Infragistics.Win.UltraWinTree
         Public Property NodeTextColumn As UltraTreeNodeColumn
         Public Property ColumnAutoSizeMode As Integer
         Public Property CellWrapText As DefaultableBoolean
+        Public Property AllowColMoving As Integer
+        Public Property AllowSorting As DefaultableBoolean
     End Class
 
     Public Class ColumnSetsCollection
@@ -382,6 +408,9 @@ Namespace Infragistics.Win.UltraWinTree
         Public Property Tag As Object
         Public Function EnterEditMode() As Boolean
             Return False
+        End Function
+        Public Function BeginEdit() As Boolean
+            Return EnterEditMode()
         End Function
     End Class
 
@@ -473,7 +502,7 @@ Namespace Infragistics.Win.UltraWinTree
                 Return MyBase.Nodes.Count > 0
             End Get
         End Property
-        Public ReadOnly Property Override As New Override()
+        Public Property Override As New Override()
         Public ReadOnly Property LeftImages As New ImagesCollection()
         Public ReadOnly Property RightImages As New ImagesCollection()
         Public ReadOnly Property Cells As CellsCollection
@@ -622,6 +651,58 @@ Namespace Infragistics.Win.UltraWinTree
             UpdateImage()
             For Each n In Nodes : n.Attached() : Next
         End Sub
+        Public ReadOnly Property RootNode As UltraTreeNode
+            Get
+                Dim n = Me
+                While n.Parent IsNot Nothing
+                    n = n.Parent
+                End While
+                Return n
+            End Get
+        End Property
+        Public ReadOnly Property IsRootLevelNode As Boolean
+            Get
+                Return Parent Is Nothing
+            End Get
+        End Property
+        Public ReadOnly Property HasVisibleNodes As Boolean
+            Get
+                Return Nodes.Any(Function(n) n.Visible)
+            End Get
+        End Property
+        Public ReadOnly Property IsHotTracking As Boolean
+            Get
+                Return Control IsNot Nothing AndAlso Control.HotTrackingNode Is Me
+            End Get
+        End Property
+        Public Function HasSibling(position As NodePosition) As Boolean
+            Return GetSibling(position) IsNot Nothing
+        End Function
+        ''' <summary>Moves this node next to <paramref name="node"/>.</summary>
+        Public Sub Reposition(node As UltraTreeNode, position As NodePosition)
+            Dim target = node.ParentNodesCollection
+            If target Is Nothing OrElse node Is Me Then Return
+            Dim t = Control
+            Dim own = ParentNodesCollection
+            If own IsNot Nothing Then DirectCast(Me, TreeNode).Remove()
+            Dim i = target.IndexOf(node)
+            Select Case position
+                Case NodePosition.Next : i += 1
+                Case NodePosition.First : i = 0
+                Case NodePosition.Last : i = target.Count
+            End Select
+            target.Insert(Math.Max(0, Math.Min(i, target.Count)), Me)
+        End Sub
+        Public Sub Reposition(nodes As TreeNodesCollection, index As Integer)
+            DirectCast(Me, TreeNode).Remove()
+            nodes.Insert(Math.Max(0, Math.Min(index, nodes.Count)), Me)
+        End Sub
+        ''' <summary>Cancels the label edit in progress.</summary>
+        Public Sub CancelUpdate()
+            If IsEditing Then MyBase.EndEdit(True)
+        End Sub
+        Public Sub EndCellEdit(cancel As Boolean)
+        End Sub
     End Class
 
     ''' <summary>The child nodes of a tree or a node.</summary>
@@ -736,8 +817,11 @@ Namespace Infragistics.Win.UltraWinTree
         End Function
         Public Sub SortAll()
         End Sub
-        Public Function GetEnumerator() As IEnumerator(Of UltraTreeNode) Implements IEnumerable(Of UltraTreeNode).GetEnumerator
-            Return Inner.Cast(Of UltraTreeNode)().ToList().GetEnumerator()
+        Public Function GetEnumerator() As NodeEnumerator
+            Return New NodeEnumerator(Inner.Cast(Of UltraTreeNode)())
+        End Function
+        Private Function GetEnumerator2() As IEnumerator(Of UltraTreeNode) Implements IEnumerable(Of UltraTreeNode).GetEnumerator
+            Return GetEnumerator()
         End Function
         Private Function GetEnumerator1() As IEnumerator Implements IEnumerable.GetEnumerator
             Return GetEnumerator()
@@ -758,22 +842,18 @@ Namespace Infragistics.Win.UltraWinTree
         End Property
         Public Sub SortByPosition()
         End Sub
+        Public Shadows Function GetEnumerator() As NodeEnumerator
+            Return New NodeEnumerator(Me.ToList())
+        End Function
     End Class
 
+    ''' <summary>Enumerates the nodes of one collection (not their children).</summary>
     Public Class NodeEnumerator
         Implements IEnumerator(Of UltraTreeNode)
         Private ReadOnly m_All As List(Of UltraTreeNode)
         Private m_Index As Integer = -1
-        Public Sub New(nodes As TreeNodesCollection)
-            m_All = New List(Of UltraTreeNode)
-            Dim add As Action(Of TreeNodesCollection) = Nothing
-            add = Sub(c)
-                      For Each n In c
-                          m_All.Add(n)
-                          add(n.Nodes)
-                      Next
-                  End Sub
-            add(nodes)
+        Public Sub New(nodes As IEnumerable(Of UltraTreeNode))
+            m_All = nodes.ToList()
         End Sub
         Public ReadOnly Property Current As UltraTreeNode Implements IEnumerator(Of UltraTreeNode).Current
             Get
@@ -867,7 +947,7 @@ Namespace Infragistics.Win.UltraWinTree
             End Get
         End Property
         Public ReadOnly Property SelectedNodes As New SelectedNodesCollection()
-        Public ReadOnly Property Override As New Override()
+        Public Property Override As New Override()
         Public ReadOnly Property NodeLevelOverrides As New OverrideCollection()
         Public ReadOnly Property ColumnSettings As New ColumnSettings()
         Public Property DisplayStyle As UltraTreeDisplayStyle
@@ -1014,6 +1094,7 @@ Namespace Infragistics.Win.UltraWinTree
         End Function
 
         Public Sub BeginInit() Implements ISupportInitialize.BeginInit
+            OnBeginInit()
         End Sub
 
         Public Sub EndInit() Implements ISupportInitialize.EndInit
@@ -1078,7 +1159,7 @@ Namespace Infragistics.Win.UltraWinTree
         Protected Overrides Sub OnBeforeExpand(e As TreeViewCancelEventArgs)
             MyBase.OnBeforeExpand(e)
             Dim args As New CancelableNodeEventArgs(TryCast(e.Node, UltraTreeNode))
-            RaiseEvent BeforeExpand(Me, args)
+            OnBeforeExpand(args)
             e.Cancel = args.Cancel
         End Sub
 
@@ -1117,12 +1198,39 @@ Namespace Infragistics.Win.UltraWinTree
 
         Protected Overrides Sub OnAfterCheck(e As TreeViewEventArgs)
             MyBase.OnAfterCheck(e)
-            RaiseEvent AfterCheck(Me, New NodeEventArgs(TryCast(e.Node, UltraTreeNode)))
+            OnAfterCheck(New NodeEventArgs(TryCast(e.Node, UltraTreeNode)))
+        End Sub
+
+        Protected Overridable Overloads Sub OnAfterCheck(e As NodeEventArgs)
+            RaiseEvent AfterCheck(Me, e)
+        End Sub
+
+        Protected Overridable Overloads Sub OnBeforeExpand(e As CancelableNodeEventArgs)
+            RaiseEvent BeforeExpand(Me, e)
+        End Sub
+
+        Protected Overridable Sub OnAfterCellExitEditMode(e As AfterCellExitEditModeEventArgs)
+            RaiseEvent AfterCellExitEditMode(Me, e)
+        End Sub
+
+        Protected Overridable Sub OnSelectionDragStart(e As EventArgs)
+            RaiseEvent SelectionDragStart(Me, e)
+        End Sub
+
+        Protected Overridable Sub OnBeginInit()
+        End Sub
+
+        Public Property ActiveCell As UltraTreeNodeCell
+        Public Property HotTrackingNode As UltraTreeNode
+        Public Property SelectionBehavior As SelectionBehavior
+
+        Public Sub RefreshSort()
+            If Sorted Then Sort()
         End Sub
 
         Protected Overrides Sub OnItemDrag(e As ItemDragEventArgs)
             MyBase.OnItemDrag(e)
-            RaiseEvent SelectionDragStart(Me, EventArgs.Empty)
+            OnSelectionDragStart(EventArgs.Empty)
         End Sub
 
         Public Sub PerformAction(action As UltraTreeAction, shift As Boolean, ctrl As Boolean)
