@@ -46,7 +46,7 @@ Namespace Controls
         ''' <param name="font"></param>
         ''' <param name="forecolor"></param>
         ''' <remarks></remarks>
-        Public Shared Sub DrawRtfText(ByVal graphics As Graphics, ByVal rtf As String, ByVal layoutArea As RectangleF, ByVal systemDpi As PointF, ByVal font As Font, ByVal forecolor As Color)
+        Public Shared Sub DrawRtfText(ByVal graphics As System.Drawing.Graphics, ByVal rtf As String, ByVal layoutArea As RectangleF, ByVal systemDpi As PointF, ByVal font As Font, ByVal forecolor As Color)
             If m_Drawer Is Nothing Then
                 m_Drawer = New RichTextBoxDrawer()
             End If
@@ -74,7 +74,7 @@ Namespace Controls
             End Try
         End Sub
 
-        Public Sub Draw(ByVal g As Graphics, ByVal bounds As RectangleF, ByVal systemDpi As PointF)
+        Public Sub Draw(ByVal g As System.Drawing.Graphics, ByVal bounds As RectangleF, ByVal systemDpi As PointF)
             Dim offset As PointF = bounds.Location
             ' Height is enlarged by 1.5 so that text running past the bounds still renders, and
             ' the clip later trims it. Example: 200×100 becomes 200×150.
@@ -101,7 +101,7 @@ Namespace Controls
             End Using
         End Sub
 
-        Private Sub DrawMetafileOnGivenSurface(ByVal g As Graphics, ByVal factor As PointF, ByVal metafile As Metafile, ByVal layoutArea As RectangleF, ByVal bounds As RectangleF)
+        Private Sub DrawMetafileOnGivenSurface(ByVal g As System.Drawing.Graphics, ByVal factor As PointF, ByVal metafile As Metafile, ByVal layoutArea As RectangleF, ByVal bounds As RectangleF)
             Using clip As New Region(bounds)
                 Dim gState As GraphicsState = g.Save()
                 Dim old As Region = g.Clip

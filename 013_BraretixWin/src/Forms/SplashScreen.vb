@@ -10,7 +10,7 @@ Public Class SplashScreen
         ''' <summary>
         ''' Pack 1 keeps the four bytes in the order user32 expects for BLENDFUNCTION.
         ''' </summary>
-        <Runtime.InteropServices.StructLayout(Runtime.InteropServices.LayoutKind.Sequential, Pack:=1)> _
+        <System.Runtime.InteropServices.StructLayout(System.Runtime.InteropServices.LayoutKind.Sequential, Pack:=1)> _
         Public Structure BLENDFUNCTION
             Public BlendOp As Byte
             Public BlendFlags As Byte
@@ -18,7 +18,7 @@ Public Class SplashScreen
             Public AlphaFormat As Byte
         End Structure
 
-        <Runtime.InteropServices.DllImport("user32.dll", SetLastError:=True)> _
+        <System.Runtime.InteropServices.DllImport("user32.dll", SetLastError:=True)> _
         Public Shared Function UpdateLayeredWindow(ByVal hwnd As IntPtr, _
                                                    ByVal hdcDst As IntPtr, _
                                                    ByRef pptDst As Point, _
@@ -30,27 +30,27 @@ Public Class SplashScreen
                                                    ByVal dwFlags As Int32) As Boolean
         End Function
 
-        <Runtime.InteropServices.DllImport("user32.dll", SetLastError:=True)> _
+        <System.Runtime.InteropServices.DllImport("user32.dll", SetLastError:=True)> _
         Public Shared Function GetDC(ByVal hWnd As IntPtr) As IntPtr
         End Function
 
-        <Runtime.InteropServices.DllImport("gdi32.dll", SetLastError:=True)> _
+        <System.Runtime.InteropServices.DllImport("gdi32.dll", SetLastError:=True)> _
         Public Shared Function CreateCompatibleDC(ByVal hDC As IntPtr) As IntPtr
         End Function
 
-        <Runtime.InteropServices.DllImport("user32.dll")> _
+        <System.Runtime.InteropServices.DllImport("user32.dll")> _
         Public Shared Function ReleaseDC(ByVal hWnd As IntPtr, ByVal hDC As IntPtr) As Integer
         End Function
 
-        <Runtime.InteropServices.DllImport("gdi32.dll", SetLastError:=True)> _
+        <System.Runtime.InteropServices.DllImport("gdi32.dll", SetLastError:=True)> _
         Public Shared Function DeleteDC(ByVal hdc As IntPtr) As Boolean
         End Function
 
-        <Runtime.InteropServices.DllImport("gdi32.dll")> _
+        <System.Runtime.InteropServices.DllImport("gdi32.dll")> _
         Public Shared Function SelectObject(ByVal hDC As IntPtr, ByVal hObject As IntPtr) As IntPtr
         End Function
 
-        <Runtime.InteropServices.DllImport("gdi32.dll", SetLastError:=True)> _
+        <System.Runtime.InteropServices.DllImport("gdi32.dll", SetLastError:=True)> _
         Public Shared Function DeleteObject(ByVal hObject As IntPtr) As Boolean
         End Function
     End Class

@@ -15,7 +15,7 @@ Public Class BaseExpressionLook
     Private m_propEnum As PropertyEnumerator
     Private m_ExpressionFormulaProperty As IExpressionFormulaProperty
 
-    Private m_Grid As PropertyGrid
+    Private m_Grid As VisualHint.SmartPropertyGrid.PropertyGrid
 
     Public Event DrawPreviewArea(ByVal sender As Object, ByVal e As DrawPreviewAreaArgs)
 
@@ -34,7 +34,7 @@ Public Class BaseExpressionLook
         End Get
     End Property
 
-    Public ReadOnly Property Grid() As PropertyGrid
+    Public ReadOnly Property Grid() As VisualHint.SmartPropertyGrid.PropertyGrid
         Get
             Return Me.m_Grid
         End Get

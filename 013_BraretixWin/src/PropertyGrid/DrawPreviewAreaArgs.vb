@@ -8,7 +8,7 @@ Namespace PropertyGrid
 Public Class DrawPreviewAreaArgs
 
     Private m_Look As BaseExpressionLook
-    Private m_Graphics As Graphics
+    Private m_Graphics As System.Drawing.Graphics
     Private m_PreviewRect As Rectangle
 
     Public ReadOnly Property Look() As BaseExpressionLook
@@ -17,7 +17,7 @@ Public Class DrawPreviewAreaArgs
         End Get
     End Property
 
-    Public ReadOnly Property Graphics() As Graphics
+    Public ReadOnly Property Graphics() As System.Drawing.Graphics
         Get
             Return Me.m_Graphics
         End Get
@@ -29,7 +29,7 @@ Public Class DrawPreviewAreaArgs
         End Get
     End Property
 
-    Public Sub New(ByVal look As BaseExpressionLook, ByVal graphics As Graphics, ByVal previewRect As Rectangle)
+    Public Sub New(ByVal look As BaseExpressionLook, ByVal graphics As System.Drawing.Graphics, ByVal previewRect As Rectangle)
         Me.m_Look = look
         Me.m_Graphics = graphics
         Me.m_PreviewRect = previewRect

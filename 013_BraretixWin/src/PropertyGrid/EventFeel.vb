@@ -21,7 +21,7 @@ Public Class EventFeel
         End Set
     End Property
 
-    Public Sub New(ByVal grid As PropertyGrid)
+    Public Sub New(ByVal grid As VisualHint.SmartPropertyGrid.PropertyGrid)
         MyBase.New(grid)
         Me.Control = New EventControl(grid)
         grid.InternalGrid.Controls.Add(Me.Control)

@@ -15,7 +15,7 @@ Public Class EventLook
 
     Private m_Expression As IExpressionFunctionProperty
 
-    Private m_Grid As PropertyGrid
+    Private m_Grid As VisualHint.SmartPropertyGrid.PropertyGrid
 
     Public Property ExpressionFunction() As IExpressionFunctionProperty
         Get
@@ -26,7 +26,7 @@ Public Class EventLook
         End Set
     End Property
 
-    Public ReadOnly Property Grid() As PropertyGrid
+    Public ReadOnly Property Grid() As VisualHint.SmartPropertyGrid.PropertyGrid
         Get
             Return Me.m_Grid
         End Get

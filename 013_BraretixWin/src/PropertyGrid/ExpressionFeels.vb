@@ -22,7 +22,7 @@ Public Class BaseExpressionFeel
         End Set
     End Property
 
-    Public Sub New(ByVal grid As PropertyGrid)
+    Public Sub New(ByVal grid As VisualHint.SmartPropertyGrid.PropertyGrid)
         MyBase.New(grid)
         Me.Control = New BaseExpressionControl(grid)
         grid.InternalGrid.Controls.Add(Me.Control)
@@ -46,7 +46,7 @@ Public Class BooleanExpressionFeel
 
     Inherits BaseExpressionFeel
 
-    Public Sub New(ByVal grid As PropertyGrid)
+    Public Sub New(ByVal grid As VisualHint.SmartPropertyGrid.PropertyGrid)
         ' The base constructor has already created and added a plain BaseExpressionControl.
         ' Control is then pointed at the list, which is added as well.
         MyBase.New(grid)
@@ -64,7 +64,7 @@ Public Class ColorExpressionFeel
 
     Inherits BaseExpressionFeel
 
-    Public Sub New(ByVal grid As PropertyGrid)
+    Public Sub New(ByVal grid As VisualHint.SmartPropertyGrid.PropertyGrid)
         MyBase.New(grid)
         Me.Control = New ColorExpressionControl(grid)
         grid.InternalGrid.Controls.Add(Me.Control)

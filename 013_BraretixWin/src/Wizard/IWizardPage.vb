@@ -28,6 +28,8 @@ Public Interface IWizardPage
     ''' <returns>an image representing the step icon</returns>
     ReadOnly Property PageImage() As Image
 
+    Property PageMapIcon() As Image
+
     ''' <summary>
     ''' Gets the page control to display in wizard panel
     ''' </summary>

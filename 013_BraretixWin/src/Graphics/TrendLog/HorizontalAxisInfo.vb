@@ -77,7 +77,7 @@ Namespace Graphics.TrendLog
             UpdateScrollbarInfo()
         End Sub
 
-        Public Overrides Sub Paint(ByVal g As Graphics)
+        Public Overrides Sub Paint(ByVal g As System.Drawing.Graphics)
             UpdateSetpValue(60)
             Dim baseValue As Single = GetBaseValue()
             Dim count As Integer = GetPointsNumber(baseValue)
@@ -113,7 +113,7 @@ Namespace Graphics.TrendLog
             DisplayName = GetDisplayName(baseValue - SourceStepValue)
         End Sub
 
-        Public Overrides Sub PaintAxisName(ByVal g As Graphics)
+        Public Overrides Sub PaintAxisName(ByVal g As System.Drawing.Graphics)
             Dim displayNameSize As SizeF = g.MeasureString(DisplayName, Font)
             Dim displayNameWidth As Single = displayNameSize.Width
             ' Filling the background first hides ticks and lines behind the name.

@@ -460,7 +460,7 @@ Namespace Graphics.TrendLog
             Return l_Items
         End Function
 
-        Public Sub Paint(ByVal g As Graphics)
+        Public Sub Paint(ByVal g As System.Drawing.Graphics)
             If (Me.Count <> 0) Then
 
                 If Not Me.Visible Then Return
@@ -472,7 +472,7 @@ Namespace Graphics.TrendLog
         ''' The highlight grows with the line (size 3 + Thickness). Invalid samples get no dot here;
         ''' PaintInvalidPoints draws the hovered one thicker instead.
         ''' </summary>
-        Public Sub PaintSelectedPoint(ByVal g As Graphics)
+        Public Sub PaintSelectedPoint(ByVal g As System.Drawing.Graphics)
             If (Me.MousePointInfo IsNot Nothing) Then
                 Dim l_Point As PointF = Me.MappingInfo.SourceToTarget(Me.MousePointInfo.GetDrawingPoint())
 
@@ -482,7 +482,7 @@ Namespace Graphics.TrendLog
             End If
         End Sub
 
-        Protected Sub PaintWithPath(ByVal g As Graphics)
+        Protected Sub PaintWithPath(ByVal g As System.Drawing.Graphics)
             Dim l_r As Region = Me.Region
 
             l_r.MakeEmpty()
@@ -505,7 +505,7 @@ Namespace Graphics.TrendLog
         ''' and GetRectangleOnSeries use for mouse hits. Region is emptied first so it only ever
         ''' describes the latest paint.
         ''' </summary>
-        Protected Sub PaintWithoutPath(ByVal g As Graphics, ByVal items As DataPointCollection)
+        Protected Sub PaintWithoutPath(ByVal g As System.Drawing.Graphics, ByVal items As DataPointCollection)
             Dim l_r As Region = Me.Region
 
             l_r.MakeEmpty()
@@ -558,12 +558,12 @@ Namespace Graphics.TrendLog
             End If
         End Sub
 
-        Public Sub PaintInvalidPoints(ByVal g As Graphics)
+        Public Sub PaintInvalidPoints(ByVal g As System.Drawing.Graphics)
             Me.PaintInvalidPoints(g, Me.HorizontalAxis.MappingInfo.TargetToSource(Me.Owner.TargetBounds.Left),
                                   Me.HorizontalAxis.MappingInfo.TargetToSource(Me.Owner.TargetBounds.Right), Me.Thickness)
         End Sub
 
-        Protected Sub PaintInvalidPoints(ByVal g As Graphics, ByVal startValue As Single,
+        Protected Sub PaintInvalidPoints(ByVal g As System.Drawing.Graphics, ByVal startValue As Single,
                                          ByVal endValue As Single, ByVal thickness As Integer)
 
             If (InvalidItems.Count = 0) OrElse (Owner.PaintInvalidPointMode = InvalidPointMode.None) Then Return
@@ -608,7 +608,7 @@ Namespace Graphics.TrendLog
         ''' halfway between the Y values of two valid neighbours. PointF.Empty means no place was
         ''' found, and callers skip the sample.
         ''' </summary>
-        Friend Function GetTargetLocation(g As Graphics, item As LogPoint) As PointF
+        Friend Function GetTargetLocation(g As System.Drawing.Graphics, item As LogPoint) As PointF
 
             If item.Invalid Then
                 Dim l_xValue = Me.HorizontalAxis.MappingInfo.SourceToTarget(item.X)
@@ -866,7 +866,7 @@ Namespace Graphics.TrendLog
 
 #Region " Get Data Point "
 
-        Public Function GetVirtualDataPointByValue(ByVal x As Single, ByVal y As Single, g As Graphics) As PointInfo
+        Public Function GetVirtualDataPointByValue(ByVal x As Single, ByVal y As Single, g As System.Drawing.Graphics) As PointInfo
             Dim rect As RectangleF = GetRectangleOnSeries(x, g)
 
             If rect.IsEmpty Then Return Nothing
@@ -881,7 +881,7 @@ Namespace Graphics.TrendLog
         ''' axis length in target units. An empty result means the painted series does not cross x.
         ''' The Region is cloned so the stored hit outline is left unchanged.
         ''' </summary>
-        Protected Function GetRectangleOnSeries(ByVal x As Single, ByVal g As Graphics) As RectangleF
+        Protected Function GetRectangleOnSeries(ByVal x As Single, ByVal g As System.Drawing.Graphics) As RectangleF
             Dim heightRegion As Single = 2 * MappingInfo.VerticalMapInfo.SourceToTargetLength(VerticalAxis.SourceLength)
             Dim regionOnLine As RectangleF = LogPoint.GetPointBounds(New PointF(x, 0), 8)
 
