@@ -268,7 +268,7 @@ Public Class ListView
         ' A click counts only inside the measured text, not across the whole cell, and only for
         ' cells registered with AddTextLink.
         If subItem IsNot Nothing AndAlso Not String.IsNullOrEmpty(subItem.Text) Then
-            Using g As Graphics = CreateGraphics()
+            Using g As System.Drawing.Graphics = CreateGraphics()
                 Dim textSize As SizeF = g.MeasureString(subItem.Text, Font)
                 Dim bounds As Rectangle = GetTextLinkBoundsForSubItem(item, subItem)
 
@@ -299,7 +299,7 @@ Public Class ListView
         End If
 
         If subItem IsNot Nothing AndAlso Not String.IsNullOrEmpty(subItem.Text) Then
-            Using g As Graphics = CreateGraphics()
+            Using g As System.Drawing.Graphics = CreateGraphics()
                 Dim textSize As SizeF = g.MeasureString(subItem.Text, Font)
                 Dim bounds As Rectangle = GetTextLinkBoundsForSubItem(item, subItem)
 

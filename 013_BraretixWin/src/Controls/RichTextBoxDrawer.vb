@@ -142,7 +142,7 @@ Namespace Controls
         Private Sub DrawMetaFile(ByVal metafile As Metafile, ByVal metaSize As SizeF, ByVal rtfhandle As IntPtr)
             Dim fmt As New SafeNativeMethods.FORMATRANGE()
             ' Draw the drawing surface
-            Using metaGraphics As Graphics = Graphics.FromImage(metafile)
+            Using metaGraphics As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(metafile)
                 metaGraphics.SmoothingMode = SmoothingMode.AntiAlias
                 Dim hdc As IntPtr = metaGraphics.GetHdc()
                 Dim newlParam As IntPtr

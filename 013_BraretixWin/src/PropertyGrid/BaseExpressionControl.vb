@@ -300,7 +300,7 @@ Public Class BaseExpressionControl
                             ' Empty text clears the expression to Nothing instead of storing an
                             ' empty script.
                             ExpressionProperty.Expression =
-                                New Expression(m_MultiLineText.Trim({vbCr, vbLf, vbTab}))
+                                New Expression(m_MultiLineText.Trim(vbCr, vbLf, vbTab))
                         Else
                             ExpressionProperty.Expression = Nothing
                         End If
