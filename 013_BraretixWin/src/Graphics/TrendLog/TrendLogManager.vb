@@ -482,6 +482,36 @@ Namespace Graphics.TrendLog
             ' becomes "H:mm:ss".
             Return CultureInfo.CurrentCulture.DateTimeFormat.LongTimePattern.Replace("t", "").Replace("h", "H").Trim()
         End Function
+        ''' <summary>
+        ''' Draws the trend log in the given control: no axes, series or view history yet, white
+        ''' background, and the control's paint, size, key and mouse events handled from here on.
+        ''' </summary>
+        Public Sub New(ByVal control As Control)
+            m_Control = control
+            DefaultBackColor = Color.White
+            DefaultMouseMoveColor = Color.FromArgb(48, Color.SteelBlue)
+            DefaultMouseMoveBorderColor = Color.SteelBlue
+            m_BackColor = DefaultBackColor
+            m_BackLineColor = Tools.Manager.GetGradientColor(m_BackColor, Color.Black, 0.15)
+            m_MouseMoveColor = DefaultMouseMoveColor
+            m_MouseMoveBorderColor = DefaultMouseMoveBorderColor
+            m_MouseMoveBrush = New SolidBrush(m_MouseMoveColor)
+            m_MouseMoveBorderPen = New Pen(m_MouseMoveBorderColor)
+            Me.BackColorBrush = New SolidBrush(m_BackColor)
+            _Images = New Dictionary(Of String, Object)
+            m_ToolTip = New ToolTip
+            m_PreviousViews = New List(Of Command)
+            m_NextViews = New List(Of Command)
+            m_VerticalAxis = New VerticalAxisCollection
+            m_HorizontalAxis = New HorizontalAxisCollection
+            m_SelectedAxis = New SelectedAxisCollection
+            m_Background = New BackgroundInfo(Me)
+            PaintTimer = New System.Timers.Timer(500) With {.AutoReset = False}
+
+            Me.Initialize()
+            Me.AddHandlers()
+        End Sub
+
         Protected Sub Initialize()
             m_Series = New SeriesCollection(Me, "Curves")
 
