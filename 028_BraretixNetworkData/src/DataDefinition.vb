@@ -265,7 +265,7 @@ Public Class DynamicNetworkObject
     ''' </summary>
     ''' <param name="relativeToObject">The reference network object.</param>
     ''' <returns>The path of this object relative to the reference object.</returns>
-    Public Function GetRelativePath(relativeToObject As INetworkObject) As String Implements INetworkObject.GetRelativePath, ISupportsQueryPath.GetRelativePath
+    Public Function GetRelativePath(relativeToObject As INetworkObject) As String Implements INetworkObject.GetRelativePath
         ' Relative to itself, the path is the object's own name, not an empty string.
         If relativeToObject Is Me Then
             Return Name

@@ -4,6 +4,12 @@ Imports Braretix.Network.Data.Services
 ''' for services and hierarchical search. </summary>
 Public Interface INetworkObject
 
+  Property Name() As String
+
+  ReadOnly Property Owner() As INetworkObject
+
+  ReadOnly Property Path() As String
+
   ''' <summary> Allows to get owner of a given type, possibly itself, by searching up in the hierarchy
   ''' of objects. </summary>
   ''' <typeparam name="T"> Specifies the type of object to get. </typeparam>

@@ -46,7 +46,7 @@ Public MustInherit Class RootEntity
     ''' Computed on every call by walking the owners, e.g. Root, Device and Point give "Root",
     ''' separator, "Device", separator, "Point". The root gets no leading separator.
     ''' </summary>
-    Public ReadOnly Property Path() As String Implements Braretix.Shared.Tools.ISupportsQueryPath.Path
+    Public ReadOnly Property Path() As String Implements Braretix.Shared.Tools.ISupportsQueryPath.Path, INetworkObject.Path
         Get
             If Owner Is Nothing Then Return ProgrammaticName
             Return Owner.Path & DataObjectServer.ObjectPathSeparator & ProgrammaticName
@@ -117,7 +117,7 @@ Public MustInherit Class RootEntity
     ''' <remarks>
     ''' Default implementation is never rejecting anything
     ''' </remarks>
-    Friend Overridable Function IsChildValidInCollection(Of T As INetworkObject)(ByVal collection As GenericNetworkObjectCollection(Of T), ByVal child As INetworkObject) As Boolean
+    Friend Overridable Function IsChildValidInCollection(Of T As INetworkObject)(ByVal collection As GenericNetworkObjectCollection(Of T), ByVal child As INetworkObject) As Boolean Implements IChildObjectCollectionManager.IsChildValidInCollection
         ' Returning False rejects the child. Subclasses override this to enforce which objects
         ' a container accepts.
         Return True

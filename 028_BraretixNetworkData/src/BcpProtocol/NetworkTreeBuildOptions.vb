@@ -1,4 +1,3 @@
-Namespace BcpProtocol.Database
 ''' <summary>
 ''' Each member is a single bit so options combine with Or, for example Name Or Handle gives
 ''' &amp;H3.
@@ -55,4 +54,3 @@ Public Enum NetworkTreeBuildOptions
     All = &HFFF
 
 End Enum
-End Namespace
