@@ -679,9 +679,9 @@ Partial Public MustInherit Class DataObjectServer
         AddService(Me)
     End Sub
 
-    Public MustOverride ReadOnly Property MaximumDatabaseFileSize As Integer Implements IObjectServer.MaximumDatabaseFileSize
+    Public MustOverride ReadOnly Property MaximumDatabaseFileSize As Integer
 
-    Public MustOverride ReadOnly Property Networks As GenericNetworkObjectCollection(Of Network) Implements IObjectServer.Networks
+    Public MustOverride ReadOnly Property Networks As GenericNetworkObjectCollection(Of Network)
 
     Public Shared Function GetInvalidNameChars() As Char()
         ' A new array is returned on each call, so callers may change it without affecting

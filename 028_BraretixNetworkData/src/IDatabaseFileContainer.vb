@@ -2,6 +2,8 @@
 ''' simple API for working with files from within the object. </summary>
 Public Interface IDatabaseFileContainer
 
+  ReadOnly Property DatabaseFiles() As GenericNetworkObjectCollection(Of DatabaseFile)
+
   ''' <summary> Creates a new DatabaseFile with the given name. </summary>
   Function AddDatabaseFile(ByVal filename As String) As DatabaseFile
 

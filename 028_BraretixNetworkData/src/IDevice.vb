@@ -1,6 +1,8 @@
 Public Interface IDevice
   Inherits INetworkObject
 
+  ReadOnly Property AccessKeyValue() As String
+
   ''' <summary>
   ''' Each implementation sets the compatibility rule; only the signature is fixed here.
   ''' </summary>

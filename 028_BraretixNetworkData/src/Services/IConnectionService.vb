@@ -9,6 +9,10 @@ Namespace Services
 
         ReadOnly Property ConnectionDisplayName() As String
 
+        ReadOnly Property IsOpen() As Boolean
+
+        ReadOnly Property IsEnabledForCommunication() As Boolean
+
         Sub CloseConnection()
 
     End Interface

@@ -126,7 +126,7 @@ Public MustInherit Class BcpCommunicationManager
 
     Public Sub Connect(ByVal serverEndPoint As IPEndPoint, _
                        ByVal authenticationCode As String)
-        Me.Connect(serverEndPoint, authenticationCode, Nothing)
+        Me.Connect(serverEndPoint, authenticationCode, CType(Nothing, List(Of BcpTunnelEndPointInfo)))
     End Sub
 
     ''' <summary>
@@ -396,7 +396,7 @@ Public MustInherit Class BcpCommunicationManager
         tempInfo = username + ":" + password + ":" + responseData.Challenge
         ' Example: user "op", password "pw" and challenge "abc" hash the 9 bytes of "op:pw:abc".
         ' MD5 yields 16 bytes, which Base64 turns into 24 characters.
-        challengeBytes = Encoding.UTF8.GetBytes(tempInfo)
+        challengeBytes = System.Text.Encoding.UTF8.GetBytes(tempInfo)
 
         'The digest is calculated by the following recipe:
         ' - Encode the challenge with the username and password

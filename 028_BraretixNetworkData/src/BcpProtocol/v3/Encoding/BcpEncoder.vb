@@ -86,7 +86,7 @@ Namespace BcpProtocol.v3.Encoding
             Dim intValue As Integer
 
             intValue = Convert.ToInt32(value)
-            payloadBuffer = BinaryConverter.GetBytes(intValue, Endianness.Big)
+            payloadBuffer = BinaryConverter.GetBytes(intValue, Endianness.BigEndian)
             stream.Write(payloadBuffer, 0, 4)
         End Sub
 
@@ -112,7 +112,7 @@ Namespace BcpProtocol.v3.Encoding
         Protected Overridable Sub EncodeInteger(ByVal value As Integer, ByVal stream As Stream)
             Dim payloadBuffer As Byte()
 
-            payloadBuffer = BinaryConverter.GetBytes(value, Endianness.Big)
+            payloadBuffer = BinaryConverter.GetBytes(value, Endianness.BigEndian)
             stream.Write(payloadBuffer, 0, 4)
         End Sub
 
@@ -135,7 +135,7 @@ Namespace BcpProtocol.v3.Encoding
         Protected Overridable Sub EncodeEnumeration(ByVal value As Integer, ByVal stream As Stream)
             Dim payloadBuffer As Byte()
 
-            payloadBuffer = BinaryConverter.GetBytes(value, Endianness.Big)
+            payloadBuffer = BinaryConverter.GetBytes(value, Endianness.BigEndian)
             stream.Write(payloadBuffer, 0, 4)
         End Sub
 
@@ -160,7 +160,7 @@ Namespace BcpProtocol.v3.Encoding
                 'Write length of the string (16bits)
                 shortlength = CShort(utf8Array.Length)
                 ' CShort throws OverflowException when the UTF-8 form is longer than 32767 bytes.
-                payloadBuffer = BinaryConverter.GetBytes(shortlength, Endianness.Big)
+                payloadBuffer = BinaryConverter.GetBytes(shortlength, Endianness.BigEndian)
                 stream.Write(payloadBuffer, 0, 2)
 
                 stream.Write(utf8Array, 0, utf8Array.Length)

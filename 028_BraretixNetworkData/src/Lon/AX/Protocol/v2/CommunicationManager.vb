@@ -739,7 +739,7 @@ Namespace Lon.AX.Protocol.v2
             Return MessageGetNvLinks.ToNetworkVariableLinkCollection(CType(variable.Network, LonNetwork), targets, allowDuplicateSubnetNodeId)
         End Function
 
-        Private Sub ModifyNetworkVariableBindings(ByVal actions As ICollection(Of Braretix.Network.Data.Roles.NetworkVariableBindingAction)) Implements IAXCommunicationLayer.ModifyNetworkVariableBindings
+        Private Sub ModifyNetworkVariableBindings(ByVal actions As ICollection(Of Braretix.Network.Data.Lon.NetworkVariableBindingAction)) Implements IAXCommunicationLayer.ModifyNetworkVariableBindings
             If actions.Count = 0 Then Return
 
             Dim bindings As New List(Of AddNetworkVariableBindingAction)

@@ -62,6 +62,13 @@ Namespace Lon.AX.Protocol.v3
             Me.Connect(serverEndPoint, username, password, tunnelsInfo)
         End Sub
 
+        ''' <summary>
+        ''' The user read from the server when the connection was opened.
+        ''' </summary>
+        Private Function GetUserInfo() As BcpUser Implements IConnection.GetUserInfo
+            Return Me.User
+        End Function
+
         Private Sub CloseConnection() Implements IAXCommunicationLayer.CloseConnection
             Me.Disconnect()
         End Sub
@@ -74,7 +81,7 @@ Namespace Lon.AX.Protocol.v3
         ''' Obtains the requested network tree from the database
         ''' </summary>
         ''' <returns>the string resulting of the network tree parsing from the server</returns>
-        Public Function GetNetworkTree(startPointHandle As String, options As NetworkTreeBuildOptions) As String
+        Public Function GetNetworkTree(startPointHandle As String, options As NetworkTreeBuildOptions) As String Implements IAXCommunicationLayer.GetNetworkTree
             Dim request As New GetNetworkTreeRequest
             request.BuildMode = DatabaseTreeBuildMode.AllLonDevices
             request.StartPointHandle = startPointHandle

@@ -1,0 +1,24 @@
+Namespace Lon.Drf
+
+    ''' <summary>
+    ''' A DRF file read from XML, as kept by its XmlCatalog.
+    ''' </summary>
+    Public Interface IXmlDrfFile
+
+        ReadOnly Property Catalog() As XmlCatalog
+
+        ReadOnly Property Scope() As FileScope
+
+        ReadOnly Property ProgramId() As ProgramIdInfo
+
+        ReadOnly Property Name() As String
+
+    End Interface
+
+    ''' <summary>
+    ''' Marks the files of a DRF file set.
+    ''' </summary>
+    Public Interface IDrfSetElement
+    End Interface
+
+End Namespace
