@@ -23,8 +23,6 @@ Partial Public MustInherit Class Device
 
     Public MustOverride ReadOnly Property DatabaseFiles As GenericNetworkObjectCollection(Of DatabaseFile) Implements IDatabaseFileContainer.DatabaseFiles
 
-    Public MustOverride Function GetDateTime() As Date
-
 End Class
 
 Partial Public MustInherit Class DeviceFolder

@@ -35,7 +35,7 @@ Public Class DynamicNetworkObject
     ''' <summary>
     ''' Gets or sets the identifier, unique within the direct owner object, of this object.
     ''' </summary>
-    Public Overridable Property Name() As String Implements INetworkObject.Name
+    Public Overridable Property Name() As String Implements INetworkObject.Name, ISupportsQueryPath.Name
         Get
             Return m_Name
         End Get
@@ -693,7 +693,7 @@ Partial Public MustInherit Class DataObjectServer
 
     End Sub
 
-    Public Property ObjectPathSeparator As String = "\"
+    Public Shared Property ObjectPathSeparator As String = "\"
 
     Public Overridable Property Synchronizer As ISynchronizeInvoke Implements IEventSynchronizable.Synchronizer
 

@@ -3,7 +3,7 @@ Namespace Lon.Drf
     ''' <summary>
     ''' A DRF file read from XML, as kept by its XmlCatalog.
     ''' </summary>
-    Public Interface IXmlDrfFile
+    Friend Interface IXmlDrfFile
 
         ReadOnly Property Catalog() As XmlCatalog
 
@@ -14,6 +14,17 @@ Namespace Lon.Drf
         ReadOnly Property Name() As String
 
     End Interface
+
+    ''' <summary>
+    ''' Kind of a file of a DRF set.
+    ''' </summary>
+    Public Enum FileType
+        WildCard
+        Type
+        Format
+        FunctionalProfile
+        LanguageResource
+    End Enum
 
     ''' <summary>
     ''' Marks the files of a DRF file set.

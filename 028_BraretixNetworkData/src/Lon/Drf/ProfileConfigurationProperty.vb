@@ -57,7 +57,7 @@ Namespace Lon.Drf
             End Get
         End Property
 
-        Public Overrides ReadOnly Property Format() As Lon.Drf.TypeFormatInfo
+        Public Overrides ReadOnly Property Format() As TypeFormatInfo
             Get
                 Return m_Format
             End Get
@@ -85,7 +85,7 @@ Namespace Lon.Drf
             End Get
         End Property
 
-        Public Overrides Sub ChangeFormat(ByVal newFormat As Lon.Drf.TypeFormatInfo, ByVal permanent As Boolean)
+        Public Overrides Sub ChangeFormat(ByVal newFormat As TypeFormatInfo, ByVal permanent As Boolean)
             Throw New NotImplementedException()
         End Sub
 

@@ -59,13 +59,13 @@ Namespace Lon.Drf
             End Get
         End Property
 
-        Public Overrides ReadOnly Property Type() As Lon.Drf.TypeFormatInfo
+        Public Overrides ReadOnly Property Type() As TypeFormatInfo
             Get
                 Return m_Format
             End Get
         End Property
 
-        Public Overrides ReadOnly Property Format() As Lon.Drf.TypeFormatInfo
+        Public Overrides ReadOnly Property Format() As TypeFormatInfo
             Get
                 Return m_Format
             End Get
@@ -116,11 +116,11 @@ Namespace Lon.Drf
             End Get
         End Property
 
-        Public Overrides Sub ChangeFormat(ByVal newFormat As Lon.Drf.TypeFormatInfo, ByVal permanent As Boolean)
+        Public Overrides Sub ChangeFormat(ByVal newFormat As TypeFormatInfo, ByVal permanent As Boolean)
             Throw New NotImplementedException()
         End Sub
 
-        Public Overrides Sub ChangeType(ByVal newType As Lon.Drf.TypeFormatInfo, ByVal writeSIData As Boolean)
+        Public Overrides Sub ChangeType(ByVal newType As TypeFormatInfo, ByVal writeSIData As Boolean)
             Throw New NotImplementedException()
         End Sub
 
