@@ -35,7 +35,7 @@ Public Class DynamicNetworkObject
     ''' <summary>
     ''' Gets or sets the identifier, unique within the direct owner object, of this object.
     ''' </summary>
-    Public Overridable Property Name() As String Implements INetworkObject.Name
+    Public Overridable Property Name() As String Implements INetworkObject.Name, ISupportsQueryPath.Name
         Get
             Return m_Name
         End Get
@@ -265,7 +265,7 @@ Public Class DynamicNetworkObject
     ''' </summary>
     ''' <param name="relativeToObject">The reference network object.</param>
     ''' <returns>The path of this object relative to the reference object.</returns>
-    Public Function GetRelativePath(relativeToObject As INetworkObject) As String Implements INetworkObject.GetRelativePath, ISupportsQueryPath.GetRelativePath
+    Public Function GetRelativePath(relativeToObject As INetworkObject) As String Implements INetworkObject.GetRelativePath
         ' Relative to itself, the path is the object's own name, not an empty string.
         If relativeToObject Is Me Then
             Return Name
@@ -679,9 +679,9 @@ Partial Public MustInherit Class DataObjectServer
         AddService(Me)
     End Sub
 
-    Public MustOverride ReadOnly Property MaximumDatabaseFileSize As Integer Implements IObjectServer.MaximumDatabaseFileSize
+    Public MustOverride ReadOnly Property MaximumDatabaseFileSize As Integer
 
-    Public MustOverride ReadOnly Property Networks As GenericNetworkObjectCollection(Of Network) Implements IObjectServer.Networks
+    Public MustOverride ReadOnly Property Networks As GenericNetworkObjectCollection(Of Network)
 
     Public Shared Function GetInvalidNameChars() As Char()
         ' A new array is returned on each call, so callers may change it without affecting
@@ -693,7 +693,7 @@ Partial Public MustInherit Class DataObjectServer
 
     End Sub
 
-    Public Property ObjectPathSeparator As String = "\"
+    Public Shared Property ObjectPathSeparator As String = "\"
 
     Public Overridable Property Synchronizer As ISynchronizeInvoke Implements IEventSynchronizable.Synchronizer
 
