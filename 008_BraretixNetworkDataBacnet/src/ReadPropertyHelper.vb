@@ -73,7 +73,7 @@ Public MustInherit Class ReadPropertyHelper
                 Continue For
             Else
                 resultToReturn.Add(propertyToRead(pair.Key), pair.Value)
-                If updatePropertyValue AndAlso Not TypeOf pair.Value Is Braretix.Network.Data.Common.BacnetProtocol.v1.Application.Error Then
+                If updatePropertyValue AndAlso Not TypeOf pair.Value Is [Error] Then
                     propertyToRead(pair.Key).FastSetValue(pair.Value)
                 End If
             End If
@@ -128,7 +128,7 @@ Public MustInherit Class ReadPropertyHelper
         ' ThrowIfAllFailed.
         Dim ErrorFound As Boolean = True
         For Each kp As KeyValuePair(Of ObjectPropertyReference, Object) In results
-            If TypeOf kp.Value Is Braretix.Network.Data.Common.BacnetProtocol.v1.Application.Error Then
+            If TypeOf kp.Value Is [Error] Then
                 If ThrowErrorMode = ReadPropertyErrorMode.ThrowIfAnyFailed Then
                     ErrorFound = True
                     Exit For

@@ -352,19 +352,19 @@ Namespace Asn
         Private Function EncodeReal(ByVal value As Single, ByVal member As AsnMemberInfo) As AsnTagInfo
             ' Floating point values are encoded using 4 bytes.
             If member IsNot Nothing AndAlso member.IsContextSpecificTagNumber Then
-                ' The bytes are in little-endian order as BinaryConverter returns them;
+                ' The bytes are in big-endian (network) order, the order DecodeReal reads;
                 ' EncodeDouble follows the same rule.
-                Return New AsnTagInfo(member.TagNumber, AsnTagType.ContextSpecificTag, BinaryConverter.GetBytes(value, Endianness.LittleEndian))
+                Return New AsnTagInfo(member.TagNumber, AsnTagType.ContextSpecificTag, BinaryConverter.GetBytes(value, Endianness.BigEndian))
             Else
-                Return New AsnTagInfo(4, AsnTagType.PrimitiveTag, BinaryConverter.GetBytes(value, Endianness.LittleEndian))
+                Return New AsnTagInfo(4, AsnTagType.PrimitiveTag, BinaryConverter.GetBytes(value, Endianness.BigEndian))
             End If
         End Function
 
         Private Function EncodeDouble(ByVal value As Double, ByVal member As AsnMemberInfo) As AsnTagInfo
             If member IsNot Nothing AndAlso member.IsContextSpecificTagNumber Then
-                Return New AsnTagInfo(member.TagNumber, AsnTagType.ContextSpecificTag, BinaryConverter.GetBytes(value, Endianness.LittleEndian))
+                Return New AsnTagInfo(member.TagNumber, AsnTagType.ContextSpecificTag, BinaryConverter.GetBytes(value, Endianness.BigEndian))
             Else
-                Return New AsnTagInfo(5, AsnTagType.PrimitiveTag, BinaryConverter.GetBytes(value, Endianness.LittleEndian))
+                Return New AsnTagInfo(5, AsnTagType.PrimitiveTag, BinaryConverter.GetBytes(value, Endianness.BigEndian))
             End If
         End Function
 
@@ -382,16 +382,16 @@ Namespace Asn
             ' taken. A null string makes GetBytes throw ArgumentNullException.
             Select Case m_CharacterEncoding
                 Case AsnCharacterEncoding.UTF8
-                    stringBytes = Encoding.UTF8.GetBytes(value)
+                    stringBytes = System.Text.Encoding.UTF8.GetBytes(value)
                     Exit Select
                 Case AsnCharacterEncoding.ISO88591
-                    stringBytes = Encoding.GetEncoding(1252).GetBytes(value)
+                    stringBytes = System.Text.Encoding.GetEncoding(1252).GetBytes(value)
                     Exit Select
                 Case AsnCharacterEncoding.ISO10646UCS2
-                    stringBytes = Encoding.BigEndianUnicode.GetBytes(value)
+                    stringBytes = System.Text.Encoding.BigEndianUnicode.GetBytes(value)
                     Exit Select
                 Case Else
-                    stringBytes = Encoding.ASCII.GetBytes(value)
+                    stringBytes = System.Text.Encoding.ASCII.GetBytes(value)
                     Exit Select
             End Select
 
