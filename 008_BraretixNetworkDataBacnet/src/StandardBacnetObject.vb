@@ -1,0 +1,217 @@
+Imports System.Runtime.Serialization
+Imports Braretix.Network.Data.Bacnet.Asn
+Imports Braretix.Network.Data.Bacnet.Services
+Imports Braretix.Network.Data.Services
+Imports Braretix.Shared.Properties
+
+''' <summary>
+''' Base of the standard BACnet objects (clause 12) held by a device. A property value not read
+''' yet is read from the owner device on first access (ReadProperty), and a saved change is
+''' written back to it (WriteProperty). An object made without an owner only keeps its values in
+''' memory.
+''' </summary>
+<Serializable()> _
+Public MustInherit Class StandardBacnetObject
+    Inherits BacnetObject
+    Implements INetworkObject
+
+#Region "Fields"
+
+    <NonSerialized()> _
+    Private m_Owner As IDevice
+
+    Private m_ObjectIdentifier As ObjectIdentifier
+
+    <NonSerialized()> _
+    Private m_Services As New List(Of IService)()
+
+    ''' <summary>
+    ''' Object_Name. The field carries the BACnet property name, so Properties("ObjectName")
+    ''' finds it.
+    ''' </summary>
+    <PropertyIdentifier(PropertyIdentifier.ObjectName), AsnTagNumber(77), ReadOnce()> _
+    Private ObjectName As GenericBacnetProperty(Of String)
+
+#End Region
+
+#Region "Constructors"
+
+    Protected Sub New(ByVal owner As IDevice, ByVal identifier As ObjectIdentifier)
+        MyBase.New()
+        m_Owner = owner
+        m_ObjectIdentifier = identifier
+    End Sub
+
+    Protected Sub New(ByVal info As SerializationInfo, ByVal context As StreamingContext)
+        MyBase.New(info, context)
+        m_ObjectIdentifier = CType(info.GetValue("ObjectIdentifier", GetType(ObjectIdentifier)), ObjectIdentifier)
+    End Sub
+
+    Protected Overrides Sub GetObjectData(ByVal info As SerializationInfo, ByVal context As StreamingContext)
+        MyBase.GetObjectData(info, context)
+        info.AddValue("ObjectIdentifier", m_ObjectIdentifier)
+    End Sub
+
+    Protected Overrides Sub InitializeProperties()
+        MyBase.InitializeProperties()
+        ObjectName = New GenericBacnetProperty(Of String)(Me, "ObjectName")
+    End Sub
+
+#End Region
+
+#Region "Properties"
+
+    Public ReadOnly Property Owner As IDevice
+        Get
+            Return m_Owner
+        End Get
+    End Property
+
+    Public ReadOnly Property ObjectIdentifier As ObjectIdentifier
+        Get
+            Return m_ObjectIdentifier
+        End Get
+    End Property
+
+    Public ReadOnly Property ObjectType As ObjectType
+        Get
+            Return m_ObjectIdentifier.ObjectType
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' The Object_Name of the object.
+    ''' </summary>
+    Public Shadows Property Name As String
+        Get
+            Return ObjectName.Value
+        End Get
+        Set(value As String)
+            ObjectName.Value = value
+        End Set
+    End Property
+
+    Public ReadOnly Property ObjectNameProperty As GenericBacnetProperty(Of String)
+        Get
+            Return ObjectName
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' Whether the object sends change-of-value notifications. False unless a derived object says
+    ''' otherwise.
+    ''' </summary>
+    Public Overridable ReadOnly Property SupportsCovNotifications As Boolean
+        Get
+            Return False
+        End Get
+    End Property
+
+#End Region
+
+#Region "Device access"
+
+    ''' <summary>
+    ''' Reads the value of one of the object's properties from the owner device.
+    ''' </summary>
+    Public Sub ReadProperty(ByVal prop As BacnetProperty)
+        Dim service As IBacnetService = TryCast(m_Owner, IBacnetService)
+        If service Is Nothing Then Exit Sub
+
+        prop.FastSetValue(service.ReadObjectProperty(m_ObjectIdentifier, prop.PropertyIdentifier, prop.ValueType, -1, prop.NetworkTimeOut))
+    End Sub
+
+    ''' <summary>
+    ''' Writes the value of one of the object's properties to the owner device.
+    ''' </summary>
+    Public Sub WriteProperty(ByVal prop As BacnetProperty)
+        Dim service As IBacnetService = TryCast(m_Owner, IBacnetService)
+        If service Is Nothing Then Exit Sub
+
+        service.WriteObjectProperty(m_ObjectIdentifier, prop.PropertyIdentifier, prop.Value, -1, -1, prop.NetworkTimeOut)
+    End Sub
+
+#End Region
+
+#Region "INetworkObject"
+
+    Public Function GetOwnerOfType(Of T As INetworkObject)() As T Implements INetworkObject.GetOwnerOfType
+        If m_Owner Is Nothing Then Return Nothing
+        If TypeOf CObj(m_Owner) Is T Then Return DirectCast(CObj(m_Owner), T)
+        Return m_Owner.GetOwnerOfType(Of T)()
+    End Function
+
+    Public Function GetOwnerOfType(ByVal type As Type) As INetworkObject Implements INetworkObject.GetOwnerOfType
+        If m_Owner Is Nothing Then Return Nothing
+        If type.IsAssignableFrom(m_Owner.GetType()) Then Return m_Owner
+        Return m_Owner.GetOwnerOfType(type)
+    End Function
+
+    ''' <summary>
+    ''' A BACnet object holds no child objects.
+    ''' </summary>
+    Private Function GetChildLists() As IEnumerable(Of IEnumerable(Of INetworkObject)) Implements INetworkObject.GetChildLists
+        Return New List(Of IEnumerable(Of INetworkObject))()
+    End Function
+
+    Public Function GetRoot() As INetworkObject Implements INetworkObject.GetRoot
+        If m_Owner Is Nothing Then Return Me
+        Return m_Owner.GetRoot()
+    End Function
+
+    Public Sub AddService(ByVal service As IService) Implements INetworkObject.AddService
+        If service Is Nothing Then Return
+
+        Dim existingService As IService = Me.GetService(service.GetType())
+        If existingService IsNot Nothing Then m_Services.Remove(existingService)
+
+        m_Services.Add(service)
+    End Sub
+
+    Public Function GetService(Of T As IService)() As T Implements INetworkObject.GetService
+        Return CType(Me.GetService(GetType(T)), T)
+    End Function
+
+    Public Function GetService(ByVal serviceType As Type) As IService Implements INetworkObject.GetService
+        Return m_Services.Find(Function(service As IService) serviceType.IsAssignableFrom(service.GetType()))
+    End Function
+
+    Public Function RemoveService(Of T As IService)() As T Implements INetworkObject.RemoveService
+        Return CType(Me.RemoveService(GetType(T)), T)
+    End Function
+
+    Public Function RemoveService(ByVal serviceType As Type) As IService Implements INetworkObject.RemoveService
+        Dim service As IService = Me.GetService(serviceType)
+        If service IsNot Nothing Then
+            m_Services.Remove(service)
+        End If
+
+        Return service
+    End Function
+
+    ''' <summary>
+    ''' A BACnet object holds no child objects, so nothing is found.
+    ''' </summary>
+    Public Function FindFirstObject(Of T As INetworkObject)(ByVal predicate As Predicate(Of T)) As T Implements INetworkObject.FindFirstObject
+        Return Nothing
+    End Function
+
+    Public Function FindObjects(Of T As INetworkObject)(ByVal predicate As Predicate(Of T), ByVal result As IList(Of T), ByVal maximum As Integer) As IEnumerable(Of T) Implements INetworkObject.FindObjects
+        Return result
+    End Function
+
+    ''' <summary>
+    ''' The path of the object below its device: the device's relative path and the object's
+    ''' identifier.
+    ''' </summary>
+    Public Function GetRelativePath(ByVal relativeToObject As INetworkObject) As String Implements INetworkObject.GetRelativePath
+        If relativeToObject Is Me OrElse m_Owner Is Nothing Then
+            Return m_ObjectIdentifier.ToString()
+        End If
+
+        Return m_Owner.GetRelativePath(relativeToObject) & DataObjectServer.ObjectPathSeparator & m_ObjectIdentifier.ToString()
+    End Function
+
+#End Region
+
+End Class
