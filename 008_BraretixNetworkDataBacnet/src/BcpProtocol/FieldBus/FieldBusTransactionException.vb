@@ -10,21 +10,21 @@ Namespace BcpProtocol.FieldBus
 
 #Region " Attributes "
 
-    Private m_ErrorClass As Braretix.Network.Data.BcpProtocol.v3.FieldBus.ErrorClass
-    Private m_ErrorCode As Braretix.Network.Data.BcpProtocol.v3.FieldBus.ErrorCode
+    Private m_ErrorClass As Braretix.Network.Data.Bacnet.ErrorClass
+    Private m_ErrorCode As Braretix.Network.Data.Bacnet.ErrorCode
     Private m_CustomError As Bacnet.BcpProtocol.FieldBus.FieldBusErrorResponse
 
 #End Region
 
 #Region " Properties "
 
-    Public ReadOnly Property ErrorClass() As Braretix.Network.Data.BcpProtocol.v3.FieldBus.ErrorClass
+    Public ReadOnly Property ErrorClass() As Braretix.Network.Data.Bacnet.ErrorClass
       Get
         Return Me.m_ErrorClass
       End Get
     End Property
 
-    Public ReadOnly Property ErrorCode() As Braretix.Network.Data.BcpProtocol.v3.FieldBus.ErrorCode
+    Public ReadOnly Property ErrorCode() As Braretix.Network.Data.Bacnet.ErrorCode
       Get
         Return Me.m_ErrorCode
       End Get
@@ -56,19 +56,19 @@ Namespace BcpProtocol.FieldBus
       MyBase.New(info, context)
     End Sub
 
-    Public Sub New(ByVal message As String, ByVal errorClass As Braretix.Network.Data.BcpProtocol.v3.FieldBus.ErrorClass, ByVal errorCode As Braretix.Network.Data.BcpProtocol.v3.FieldBus.ErrorCode)
+    Public Sub New(ByVal message As String, ByVal errorClass As Braretix.Network.Data.Bacnet.ErrorClass, ByVal errorCode As Braretix.Network.Data.Bacnet.ErrorCode)
       MyBase.New(message)
       Me.m_ErrorClass = errorClass
       Me.m_ErrorCode = errorCode
     End Sub
 
-    Public Sub New(ByVal message As String, ByVal errorClass As Braretix.Network.Data.BcpProtocol.v3.FieldBus.ErrorClass, ByVal errorCode As Braretix.Network.Data.BcpProtocol.v3.FieldBus.ErrorCode, ByVal innerException As Exception)
+    Public Sub New(ByVal message As String, ByVal errorClass As Braretix.Network.Data.Bacnet.ErrorClass, ByVal errorCode As Braretix.Network.Data.Bacnet.ErrorCode, ByVal innerException As Exception)
       MyBase.New(message, innerException)
       Me.m_ErrorClass = errorClass
       Me.m_ErrorCode = errorCode
     End Sub
 
-    Public Sub New(ByVal message As String, ByVal errorClass As Braretix.Network.Data.BcpProtocol.v3.FieldBus.ErrorClass, ByVal errorCode As Braretix.Network.Data.BcpProtocol.v3.FieldBus.ErrorCode, ByVal innerException As Exception, ByVal customError As Bacnet.BcpProtocol.FieldBus.FieldBusErrorResponse)
+    Public Sub New(ByVal message As String, ByVal errorClass As Braretix.Network.Data.Bacnet.ErrorClass, ByVal errorCode As Braretix.Network.Data.Bacnet.ErrorCode, ByVal innerException As Exception, ByVal customError As Bacnet.BcpProtocol.FieldBus.FieldBusErrorResponse)
       MyBase.New(message, innerException)
       Me.m_ErrorClass = errorClass
       Me.m_ErrorCode = errorCode
