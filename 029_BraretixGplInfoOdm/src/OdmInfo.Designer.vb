@@ -98,6 +98,12 @@ Public Class OdmInfo
         End Get
     End Property
     
+    Public Shared ReadOnly Property ComSensorModelName() As String
+        Get
+            Return ResourceManager.GetString("ComSensorModelName", resourceCulture)
+        End Get
+    End Property
+    
     Public Shared ReadOnly Property ComSensorModelType() As String
         Get
             Return ResourceManager.GetString("ComSensorModelType", resourceCulture)
@@ -269,6 +275,12 @@ Public Class OdmInfo
     Public Shared ReadOnly Property EcbVavsOName() As String
         Get
             Return ResourceManager.GetString("EcbVavsOName", resourceCulture)
+        End Get
+    End Property
+    
+    Public Shared ReadOnly Property EcbVavSv2Name() As String
+        Get
+            Return ResourceManager.GetString("EcbVavSv2Name", resourceCulture)
         End Get
     End Property
     
@@ -455,6 +467,24 @@ Public Class OdmInfo
     Public Shared ReadOnly Property Ecl403TemplateName() As String
         Get
             Return ResourceManager.GetString("Ecl403TemplateName", resourceCulture)
+        End Get
+    End Property
+    
+    Public Shared ReadOnly Property Ecl600AHUName() As String
+        Get
+            Return ResourceManager.GetString("Ecl600AHUName", resourceCulture)
+        End Get
+    End Property
+    
+    Public Shared ReadOnly Property Ecl600AHUPid() As String
+        Get
+            Return ResourceManager.GetString("Ecl600AHUPid", resourceCulture)
+        End Get
+    End Property
+    
+    Public Shared ReadOnly Property Ecl600AHUTemplateName() As String
+        Get
+            Return ResourceManager.GetString("Ecl600AHUTemplateName", resourceCulture)
         End Get
     End Property
     
@@ -686,6 +716,24 @@ Public Class OdmInfo
         End Get
     End Property
     
+    Public Shared ReadOnly Property EclVavSV2Name() As String
+        Get
+            Return ResourceManager.GetString("EclVavSV2Name", resourceCulture)
+        End Get
+    End Property
+    
+    Public Shared ReadOnly Property EclVavSV2Pid() As String
+        Get
+            Return ResourceManager.GetString("EclVavSV2Pid", resourceCulture)
+        End Get
+    End Property
+    
+    Public Shared ReadOnly Property EclVavSV2TemplateName() As String
+        Get
+            Return ResourceManager.GetString("EclVavSV2TemplateName", resourceCulture)
+        End Get
+    End Property
+    
     Public Shared ReadOnly Property EclVavTemplateName() As String
         Get
             Return ResourceManager.GetString("EclVavTemplateName", resourceCulture)
@@ -851,6 +899,12 @@ Public Class OdmInfo
     Public Shared ReadOnly Property ECSmartAirTName() As String
         Get
             Return ResourceManager.GetString("ECSmartAirTName", resourceCulture)
+        End Get
+    End Property
+    
+    Public Shared ReadOnly Property ECSmartComfortModelName() As String
+        Get
+            Return ResourceManager.GetString("ECSmartComfortModelName", resourceCulture)
         End Get
     End Property
     
@@ -1028,6 +1082,12 @@ Public Class OdmInfo
         End Get
     End Property
     
+    Public Shared ReadOnly Property ECxLightBlindModelName() As String
+        Get
+            Return ResourceManager.GetString("ECxLightBlindModelName", resourceCulture)
+        End Get
+    End Property
+    
     Public Shared ReadOnly Property ECxLightBlindModelType() As String
         Get
             Return ResourceManager.GetString("ECxLightBlindModelType", resourceCulture)
@@ -1043,6 +1103,18 @@ Public Class OdmInfo
     Public Shared ReadOnly Property Ecys1000Name() As String
         Get
             Return ResourceManager.GetString("Ecys1000Name", resourceCulture)
+        End Get
+    End Property
+    
+    Public Shared ReadOnly Property ExternalEmulatorInstallationId() As String
+        Get
+            Return ResourceManager.GetString("ExternalEmulatorInstallationId", resourceCulture)
+        End Get
+    End Property
+    
+    Public Shared ReadOnly Property ExternalEmulatorProductName() As String
+        Get
+            Return ResourceManager.GetString("ExternalEmulatorProductName", resourceCulture)
         End Get
     End Property
     
@@ -1082,6 +1154,12 @@ Public Class OdmInfo
         End Get
     End Property
     
+    Public Shared ReadOnly Property IRRemoteModelName() As String
+        Get
+            Return ResourceManager.GetString("IRRemoteModelName", resourceCulture)
+        End Get
+    End Property
+    
     Public Shared ReadOnly Property IRRemoteModelType() As String
         Get
             Return ResourceManager.GetString("IRRemoteModelType", resourceCulture)
@@ -1103,6 +1181,27 @@ Public Class OdmInfo
     Public Shared ReadOnly Property KFactorTypeIndex() As String
         Get
             Return ResourceManager.GetString("KFactorTypeIndex", resourceCulture)
+        End Get
+    End Property
+    
+    Public Shared ReadOnly Property LcdAboutScreenPreview() As System.Drawing.Bitmap
+        Get
+            Dim obj As Object = ResourceManager.GetObject("LcdAboutScreenPreview", resourceCulture)
+            Return CType(obj,System.Drawing.Bitmap)
+        End Get
+    End Property
+    
+    Public Shared ReadOnly Property LcdMainScreenPreview() As System.Drawing.Bitmap
+        Get
+            Dim obj As Object = ResourceManager.GetObject("LcdMainScreenPreview", resourceCulture)
+            Return CType(obj,System.Drawing.Bitmap)
+        End Get
+    End Property
+    
+    Public Shared ReadOnly Property LcdMainScreenPreviewECY() As System.Drawing.Bitmap
+        Get
+            Dim obj As Object = ResourceManager.GetObject("LcdMainScreenPreviewECY", resourceCulture)
+            Return CType(obj,System.Drawing.Bitmap)
         End Get
     End Property
     
@@ -1134,6 +1233,12 @@ Public Class OdmInfo
     Public Shared ReadOnly Property MultiSensorMName() As String
         Get
             Return ResourceManager.GetString("MultiSensorMName", resourceCulture)
+        End Get
+    End Property
+    
+    Public Shared ReadOnly Property MultiSensorModelName() As String
+        Get
+            Return ResourceManager.GetString("MultiSensorModelName", resourceCulture)
         End Get
     End Property
     
@@ -1179,6 +1284,24 @@ Public Class OdmInfo
         End Get
     End Property
     
+    Public Shared ReadOnly Property RJ9GatewayModelName() As String
+        Get
+            Return ResourceManager.GetString("RJ9GatewayModelName", resourceCulture)
+        End Get
+    End Property
+    
+    Public Shared ReadOnly Property RJ9GatewayModelType() As String
+        Get
+            Return ResourceManager.GetString("RJ9GatewayModelType", resourceCulture)
+        End Get
+    End Property
+    
+    Public Shared ReadOnly Property RJ9GatewayName() As String
+        Get
+            Return ResourceManager.GetString("RJ9GatewayName", resourceCulture)
+        End Get
+    End Property
+    
     Public Shared ReadOnly Property ShortCompanyName() As String
         Get
             Return ResourceManager.GetString("ShortCompanyName", resourceCulture)
@@ -1194,6 +1317,34 @@ Public Class OdmInfo
     Public Shared ReadOnly Property SmartButtonName() As String
         Get
             Return ResourceManager.GetString("SmartButtonName", resourceCulture)
+        End Get
+    End Property
+    
+    Public Shared ReadOnly Property SmartSenseCompanyLogo() As System.Drawing.Bitmap
+        Get
+            Dim obj As Object = ResourceManager.GetObject("SmartSenseCompanyLogo", resourceCulture)
+            Return CType(obj,System.Drawing.Bitmap)
+        End Get
+    End Property
+    
+    Public Shared ReadOnly Property SmartSenseCustomImage() As System.Drawing.Bitmap
+        Get
+            Dim obj As Object = ResourceManager.GetObject("SmartSenseCustomImage", resourceCulture)
+            Return CType(obj,System.Drawing.Bitmap)
+        End Get
+    End Property
+    
+    Public Shared ReadOnly Property SmartSenseLegacyCompanyLogo() As System.Drawing.Bitmap
+        Get
+            Dim obj As Object = ResourceManager.GetObject("SmartSenseLegacyCompanyLogo", resourceCulture)
+            Return CType(obj,System.Drawing.Bitmap)
+        End Get
+    End Property
+    
+    Public Shared ReadOnly Property SmartSenseLegacyCustomImage() As System.Drawing.Bitmap
+        Get
+            Dim obj As Object = ResourceManager.GetObject("SmartSenseLegacyCustomImage", resourceCulture)
+            Return CType(obj,System.Drawing.Bitmap)
         End Get
     End Property
     
