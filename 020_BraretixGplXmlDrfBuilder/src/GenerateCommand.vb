@@ -23,7 +23,7 @@ Public Class GenerateCommand
     ''' Holds an XmlDrfFileNameStyle and is cast back to one when the builder is set up; only
     ''' -FN:SP changes it from this default.
     ''' </summary>
-    Private m_OutputFileNameStyle As Object = XmlDrfFileNameStyle.ScopeDasInclusive
+    Private m_OutputFileNameStyle As Object = XmlDrfFileNameStyle.DrfSetName
     Private m_PrintUsage As Boolean
 
     Public ReadOnly Property Name As String Implements IXmlDrfBuilderCommand.Name
@@ -213,7 +213,7 @@ Public Class GenerateCommand
                 Case ArgumentParsingHelper.MatchesArgument(arg, "FN:SP")
                     ' No argument sets the style back to the default, so a repeated -FN:SP has
                     ' no further effect.
-                    m_OutputFileNameStyle = XmlDrfFileNameStyle.ByScopeAndProgramId
+                    m_OutputFileNameStyle = XmlDrfFileNameStyle.ScopeAndProgram
                     ' 
                     ' Command help. 
                     ' This requirement can be handle prior to the content of the command to be tolerant to invalid parameters 
@@ -274,8 +274,8 @@ Public Class GenerateCommand
         ' Add all the folders to the internal catalog 
         ' 
         DrfManager.LdrfCatalogFilePath = m_Application.WorkingDirectory
-        DrfManager.CatalogSource = DrfCatalogSourceType.External ' Must be execute first
-        DrfManager.AddFoldersToCatalog(DrfCatalogSourceType.External, m_SourceFolders.ToArray())
+        DrfManager.CatalogSource = DrfCatalogSourceType.Ldrf ' Must be execute first
+        DrfManager.AddFoldersToCatalog(DrfCatalogSourceType.Ldrf, m_SourceFolders.ToArray())
         Dim allDrfFiles = DrfManager.GetAllFiles(Of TypeFile)(False)
         ' 
         ' Prepare all exclusion sets

@@ -114,14 +114,14 @@ Public Class ListCommand
         ' 
         If Not m_SourceFolders.Count = 0 Then
             DrfManager.LdrfCatalogFilePath = m_Application.WorkingDirectory
-            DrfManager.CatalogSource = DrfCatalogSourceType.External ' Must be execute first
-            DrfManager.AddFoldersToCatalog(DrfCatalogSourceType.External, m_SourceFolders.ToArray())
+            DrfManager.CatalogSource = DrfCatalogSourceType.Ldrf ' Must be execute first
+            DrfManager.AddFoldersToCatalog(DrfCatalogSourceType.Ldrf, m_SourceFolders.ToArray())
         Else
             ' Destination mode reads the XmlDrf folder directly, with the sanity check off. No
             ' catalog file path is set here, unlike source mode.
             DrfManager.XmlDrfDirectory = m_DestinationFolder
             DrfManager.CatalogSanityCheckEnabled = False
-            DrfManager.CatalogSource = DrfCatalogSourceType.XmlDrf
+            DrfManager.CatalogSource = DrfCatalogSourceType.Xml
         End If
         Dim allDrfFiles = DrfManager.GetAllFiles(Of TypeFile)(True)
         For Each drfFile As TypeFile In allDrfFiles
