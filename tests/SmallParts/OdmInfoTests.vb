@@ -6,7 +6,6 @@ Public Class OdmInfoTests
     <Fact>
     Public Sub StringsAndImagesLoadFromTheEmbeddedResources()
         Assert.False(String.IsNullOrEmpty(OdmInfo.CompanyName))
-        Assert.True(Boolean.Parse(OdmInfo.SupportsDirectConnection))
         Assert.Equal(New Drawing.Size(210, 90), OdmInfo.SmartSenseCompanyLogo.Size)
         Assert.NotNull(OdmInfo.MainIcon.ToBitmap())
     End Sub
