@@ -7,5 +7,7 @@ Namespace Logging
         ''' </summary>
         Sub Show()
 
+        Sub ChangeImages()
+
     End Interface
 End Namespace
