@@ -215,6 +215,42 @@ Namespace Infragistics.Win
             Name = Nothing : SizeInPoints = 0 : Bold = DefaultableBoolean.Default : Italic = DefaultableBoolean.Default
             Underline = DefaultableBoolean.Default : Strikeout = DefaultableBoolean.Default
         End Sub
+        Public Property BoldAsString As String
+            Get
+                Return Bold.ToString()
+            End Get
+            Set(value As String)
+                Bold = ParseBoolean(value)
+            End Set
+        End Property
+        Public Property ItalicAsString As String
+            Get
+                Return Italic.ToString()
+            End Get
+            Set(value As String)
+                Italic = ParseBoolean(value)
+            End Set
+        End Property
+        Public Property UnderlineAsString As String
+            Get
+                Return Underline.ToString()
+            End Get
+            Set(value As String)
+                Underline = ParseBoolean(value)
+            End Set
+        End Property
+        Public Property StrikeoutAsString As String
+            Get
+                Return Strikeout.ToString()
+            End Get
+            Set(value As String)
+                Strikeout = ParseBoolean(value)
+            End Set
+        End Property
+        Private Shared Function ParseBoolean(value As String) As DefaultableBoolean
+            If String.IsNullOrEmpty(value) Then Return DefaultableBoolean.Default
+            Return CType([Enum].Parse(GetType(DefaultableBoolean), value, True), DefaultableBoolean)
+        End Function
     End Class
 
     Public MustInherit Class AppearanceBase
@@ -263,6 +299,38 @@ Namespace Infragistics.Win
             BackColorDisabled = source.BackColorDisabled : ForeColorDisabled = source.ForeColorDisabled
             FontData = New FontData()
         End Sub
+        Public Property TextHAlignAsString As String
+            Get
+                Return TextHAlign.ToString()
+            End Get
+            Set(value As String)
+                TextHAlign = CType([Enum].Parse(GetType(HAlign), value, True), HAlign)
+            End Set
+        End Property
+        Public Property TextVAlignAsString As String
+            Get
+                Return TextVAlign.ToString()
+            End Get
+            Set(value As String)
+                TextVAlign = CType([Enum].Parse(GetType(VAlign), value, True), VAlign)
+            End Set
+        End Property
+        Public Property ImageHAlignAsString As String
+            Get
+                Return ImageHAlign.ToString()
+            End Get
+            Set(value As String)
+                ImageHAlign = CType([Enum].Parse(GetType(HAlign), value, True), HAlign)
+            End Set
+        End Property
+        Public Property ImageVAlignAsString As String
+            Get
+                Return ImageVAlign.ToString()
+            End Get
+            Set(value As String)
+                ImageVAlign = CType([Enum].Parse(GetType(VAlign), value, True), VAlign)
+            End Set
+        End Property
     End Class
 
     Public Enum Alpha
@@ -526,6 +594,25 @@ Namespace Infragistics.Win
 
         Public Overridable Sub Dispose() Implements IDisposable.Dispose
         End Sub
+        Public Property LastElementEntered As UIElement
+        Public Event ElementClick As EventHandler(Of UIElementEventArgs)
+        Protected Sub OnElementClick()
+            RaiseEvent ElementClick(Me, New UIElementEventArgs(Me))
+        End Sub
+        Protected Overridable Sub PositionChildElements()
+        End Sub
+        Protected Overridable Function OnMouseDown(e As MouseEventArgs, adjustableArea As Boolean, ByRef captureMouseForElement As UIElement) As Boolean
+            Return False
+        End Function
+        Protected Overridable Function OnMouseUp(e As MouseEventArgs) As Boolean
+            Return False
+        End Function
+        Public Sub DirtyChildElements(dirty As Boolean)
+            If dirty Then
+                ChildElements.Clear()
+                PositionChildElements()
+            End If
+        End Sub
     End Class
 
     Public Class UIElementsCollection
@@ -547,6 +634,8 @@ Namespace Infragistics.Win
             MyBase.New(parent)
             Me.Text = text
         End Sub
+        Public Property TextVAlign As VAlign
+        Public Property TextHAlign As HAlign
     End Class
 
     Public Class EmbeddableUIElementBase
@@ -770,4 +859,14 @@ Namespace Infragistics.Win.Layout
         AllowAll
         AllowMoveAll
     End Enum
+End Namespace
+
+Namespace Infragistics.Win
+    Public Class CheckBoxUIElement
+        Inherits UIElement
+        Public Sub New(parent As UIElement)
+            MyBase.New(parent)
+        End Sub
+        Public Property CheckState As CheckState
+    End Class
 End Namespace

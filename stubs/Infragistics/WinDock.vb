@@ -86,6 +86,20 @@ Namespace Infragistics.Win.UltraWinDock
         Public Property TabWidth As Integer
         Public Property TabStyle As Integer
         Public Property DoubleClickAction As Integer
+        Public Property ActivePaneAppearance As AppearanceBase = New Appearance()
+        Public Property PaneAppearance As AppearanceBase = New Appearance()
+        Public Property SlidingGroupAppearance As AppearanceBase = New Appearance()
+        Public Property ActiveSlidingGroupAppearance As AppearanceBase = New Appearance()
+        Public Property SelectedSlidingGroupAppearance As AppearanceBase = New Appearance()
+        Public Property HotTrackingSlidingGroupAppearance As AppearanceBase = New Appearance()
+        Public Property HorizontalCaptionGrabHandleAppearance As AppearanceBase = New Appearance()
+        Public Property VerticalCaptionGrabHandleAppearance As AppearanceBase = New Appearance()
+        Public Property HasActiveSlidingGroupAppearance As Boolean = True
+        Public Property HasCaptionAppearance As Boolean = True
+        Public Property HasHorizontalCaptionGrabHandleAppearance As Boolean = True
+        Public Property HasVerticalCaptionGrabHandleAppearance As Boolean = True
+        Public Property HasHotTrackingSlidingGroupAppearance As Boolean = True
+        Public Property HasHotTrackingTabAppearance As Boolean = True
     End Class
 
     Public Class GroupSettings
@@ -304,6 +318,8 @@ Namespace Infragistics.Win.UltraWinDock
             End Set
         End Property
         Public Property FloatingLocation As Point
+        Public Property DockedBefore As Guid
+        Public Property DefaultPaneSettings As New PaneSettings()
     End Class
 
     Public Class DockAreasCollection
@@ -603,6 +619,14 @@ Namespace Infragistics.Win.UltraWinDock
                 c.SendToBack()
             Next
             m_Host.ResumeLayout()
+        End Sub
+        Public Property UnpinnedTabAreaAppearance As AppearanceBase = New Appearance()
+        Public Property Enabled As Boolean = True
+        Public Sub PinAll()
+            For Each p In AllControlPanes() : p.Pinned = True : Next
+        End Sub
+        Public Sub UnpinAll()
+            For Each p In AllControlPanes() : p.Pinned = False : Next
         End Sub
     End Class
 #End Region

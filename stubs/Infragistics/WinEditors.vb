@@ -38,6 +38,7 @@ Namespace Infragistics.Win.UltraWinEditors
         End Sub
         Public Sub DropDown()
         End Sub
+        Public Property IsDroppedDown As Boolean
     End Class
 
     Public Class EditorButtonsCollection
@@ -215,6 +216,13 @@ Namespace Infragistics.Win.UltraWinEditors
 
         Public Sub EndInit() Implements ISupportInitialize.EndInit
         End Sub
+        Public Event BeforeEditorButtonDropDown As BeforeEditorButtonDropDownEventHandler
+        Public Function IsItemInList() As Boolean
+            Return IsItemInList(Text)
+        End Function
+        Public Function IsItemInList(text As String) As Boolean
+            Return Items.Any(Function(i) String.Equals(i.DisplayText, text, StringComparison.CurrentCultureIgnoreCase))
+        End Function
     End Class
 
     ''' <summary>A text box with editor buttons.</summary>
@@ -259,6 +267,8 @@ Namespace Infragistics.Win.UltraWinEditors
         End Sub
         Public Sub EndInit() Implements ISupportInitialize.EndInit
         End Sub
+        Public Property NullTextAppearance As AppearanceBase = New Appearance()
+        Public Property UseFlatMode As DefaultableBoolean
     End Class
 
     ''' <summary>A date and time editor on a DateTimePicker.</summary>

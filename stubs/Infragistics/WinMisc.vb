@@ -66,6 +66,19 @@ Namespace Infragistics.Win.Misc
             End Set
         End Property
         Public Property ScrollBarLook As Object
+        Public Event MouseEnterClient As EventHandler
+        Public Event MouseLeaveClient As EventHandler
+        Public Event MouseDownClient As MouseEventHandler
+        Public Event MouseUpClient As MouseEventHandler
+        Protected Overrides Sub OnControlAdded(e As ControlEventArgs)
+            MyBase.OnControlAdded(e)
+            If e.Control Is ClientArea Then
+                AddHandler ClientArea.MouseEnter, Sub(s, a) RaiseEvent MouseEnterClient(Me, a)
+                AddHandler ClientArea.MouseLeave, Sub(s, a) RaiseEvent MouseLeaveClient(Me, a)
+                AddHandler ClientArea.MouseDown, Sub(s, a) RaiseEvent MouseDownClient(Me, a)
+                AddHandler ClientArea.MouseUp, Sub(s, a) RaiseEvent MouseUpClient(Me, a)
+            End If
+        End Sub
     End Class
 
     ''' <summary>A label with an appearance.</summary>

@@ -106,6 +106,11 @@ Namespace Infragistics.Win.UltraWinStatusBar
                 Return New UIElement() With {.Rect = If(m_Item Is Nothing, Rectangle.Empty, m_Item.Bounds)}
             End Get
         End Property
+        Public ReadOnly Property UltraStatusBar As UltraStatusBar
+            Get
+                Return m_Bar
+            End Get
+        End Property
     End Class
 
     Public Class StatusPanelsCollection
@@ -204,6 +209,12 @@ Namespace Infragistics.Win.UltraWinStatusBar
         Protected Overrides Sub Dispose(disposing As Boolean)
             If disposing Then m_Timer.Dispose()
             MyBase.Dispose(disposing)
+        End Sub
+        Public Sub BeginUpdate()
+            SuspendLayout()
+        End Sub
+        Public Sub EndUpdate()
+            ResumeLayout()
         End Sub
     End Class
 

@@ -3,6 +3,7 @@
 ' menu strip, its toolbars as tool strips, and raises ToolClick with the clicked tool.
 Imports System.ComponentModel
 Imports Infragistics.Shared
+Imports System.Runtime.Serialization
 
 Namespace Infragistics.Win.UltraWinToolbars
 
@@ -30,6 +31,7 @@ Namespace Infragistics.Win.UltraWinToolbars
         [Default]
         ImageAndText
         ImageOnlyOnToolbars
+        ImageOnlyOnMenus
         TextOnlyAlways
         TextOnlyInMenus
         DefaultForToolType
@@ -96,7 +98,9 @@ Namespace Infragistics.Win.UltraWinToolbars
     Public Enum RibbonDisplayMode
         [Default]
         Normal
+        Standard
         Minimized
+        MinimizedToTabs
         AutoHide
     End Enum
     Public Enum DockWithinContainerBaseType
@@ -212,9 +216,9 @@ Namespace Infragistics.Win.UltraWinToolbars
         Public Property AppearancesLarge As New AppearancesHolder()
 
         ''' <summary>The tools of this key in the toolbars, menus and ribbon groups.</summary>
-        Public ReadOnly Property ToolInstances As List(Of ToolBase)
+        Public ReadOnly Property ToolInstances As ToolsCollection
             Get
-                Dim r As New List(Of ToolBase)
+                Dim r As New ToolsCollection(Nothing) With {.IsView = True}
                 Dim m = If(Owner Is Nothing, Nothing, Owner.ToolbarsManager)
                 If m IsNot Nothing Then r.AddRange(m.AllInstances().Where(Function(t) String.Equals(t.Key, Owner.Key, StringComparison.OrdinalIgnoreCase)))
                 Return r
@@ -269,6 +273,7 @@ Namespace Infragistics.Win.UltraWinToolbars
         Public Property HasDockedAppearance As Boolean = True
         Public Property HasFloatingAppearance As Boolean = True
         Public Property ShowInCustomizer As DefaultableBoolean
+        Public Property FillEntireRow As DefaultableBoolean
     End Class
 #End Region
 
@@ -283,6 +288,10 @@ Namespace Infragistics.Win.UltraWinToolbars
         Public Sub New(key As String)
             Me.Key = key
             m_SharedProps.Owner = Me
+        End Sub
+
+        Protected Sub New(info As SerializationInfo, context As StreamingContext)
+            Me.New(info.GetString("Key"))
         End Sub
 
         Friend Shared Function MenuText(caption As String) As String
@@ -358,28 +367,54 @@ Namespace Infragistics.Win.UltraWinToolbars
         End Property
 
         ''' <summary>A new instance of this tool (same type and key) for a toolbar, menu or group.</summary>
-        Friend Overridable Function CreateInstance() As ToolBase
-            Return DirectCast(Activator.CreateInstance(Me.GetType(), Key), ToolBase)
+        Friend Function CreateInstance() As ToolBase
+            Return Clone(True)
         End Function
 
-        Public Overridable Function Clone() As ToolBase
-            Dim t = CreateInstance()
-            t.SharedProps.Caption = SharedProps.Caption
-            t.SharedProps.Enabled = SharedProps.Enabled
-            t.SharedProps.Visible = SharedProps.Visible
-            t.SharedProps.Category = SharedProps.Category
-            t.SharedProps.Tag = SharedProps.Tag
-            t.SharedProps.ToolTipText = SharedProps.ToolTipText
-            t.SharedProps.AppearancesSmall = SharedProps.AppearancesSmall
-            t.SharedProps.AppearancesLarge = SharedProps.AppearancesLarge
+        ''' <summary>A copy of this tool; cloneNewInstance asks for a new instance of the key.</summary>
+        Protected Overridable Function Clone(cloneNewInstance As Boolean) As ToolBase
+            Dim t = DirectCast(Activator.CreateInstance(Me.GetType(), Key), ToolBase)
+            t.InitializeFrom(Me, cloneNewInstance)
             Return t
         End Function
+
+        Protected Overridable Sub InitializeFrom(source As ToolBase, cloneNewInstance As Boolean)
+            Key = source.Key
+        End Sub
+
+        Protected Overridable Function GetMenuUIElement(tool As ToolBase, parentElement As UIElement, menuItemContext As Object) As UIElement
+            Return New PopupMenuItemUIElement(parentElement, menuItemContext)
+        End Function
+
+        Public Event ToolClick As ToolClickEventHandler
+
+        ''' <summary>Raises ToolClick on this tool and on its manager.</summary>
+        Protected Overridable Sub OnToolClick()
+            Dim e As New ToolClickEventArgs(Me, Nothing)
+            RaiseEvent ToolClick(Me, e)
+            Dim m = ToolbarsManager
+            If m IsNot Nothing Then m.OnToolClick(e)
+        End Sub
+
+        Friend Sub RaiseToolClick(e As ToolClickEventArgs)
+            RaiseEvent ToolClick(Me, e)
+        End Sub
+
+        Public Property CustomizedImage As Image
+        Public ReadOnly Property Index As Integer
+            Get
+                Return If(m_Collection Is Nothing, -1, m_Collection.IndexOf(Me))
+            End Get
+        End Property
     End Class
 
     Public Class ButtonTool
         Inherits ToolBase
         Public Sub New(key As String)
             MyBase.New(key)
+        End Sub
+        Protected Sub New(info As SerializationInfo, context As StreamingContext)
+            MyBase.New(info, context)
         End Sub
     End Class
 
@@ -391,10 +426,14 @@ Namespace Infragistics.Win.UltraWinToolbars
     End Class
 
     Public Class StateButtonTool
-        Inherits ToolBase
+        Inherits ButtonTool
         Private m_Checked As Boolean
         Public Sub New(key As String)
             MyBase.New(key)
+        End Sub
+        Public Sub New(key As String, optionSetKey As String)
+            MyBase.New(key)
+            Me.OptionSetKey = optionSetKey
         End Sub
         Public Property MenuDisplayStyle As StateButtonMenuDisplayStyle
         Public Property ToolbarDisplayStyle As StateButtonToolbarDisplayStyle
@@ -435,7 +474,9 @@ Namespace Infragistics.Win.UltraWinToolbars
                         Next
                     End If
                 End If
-                If m IsNot Nothing Then m.OnToolClick(New ToolClickEventArgs(Me, Nothing))
+                Dim args As New ToolClickEventArgs(Me, Nothing)
+                RaiseToolClick(args)
+                If m IsNot Nothing Then m.OnToolClick(args)
             End Set
         End Property
         Public Sub InitializeChecked(value As Boolean)
@@ -474,6 +515,18 @@ Namespace Infragistics.Win.UltraWinToolbars
             Dim m = ToolbarsManager
             If m IsNot Nothing Then m.ShowPopup(Key)
         End Sub
+        Public Property Checked As Boolean
+        Public Event BeforeToolDropdown As BeforeToolDropdownEventHandler
+        Friend Sub RaiseBeforeToolDropdown(e As BeforeToolDropdownEventArgs)
+            RaiseEvent BeforeToolDropdown(Me, e)
+        End Sub
+        Public Sub ShowPopup()
+            DropDown()
+        End Sub
+        Public Sub ShowPopup(location As Point)
+            Dim m = ToolbarsManager
+            If m IsNot Nothing Then m.ShowPopup(Key, location)
+        End Sub
     End Class
 
     Public Class ListToolItem
@@ -497,6 +550,7 @@ Namespace Infragistics.Win.UltraWinToolbars
         Public Property Value As Object
         Public Property Index As Integer
         Public Property IsFirstInGroup As Boolean
+        Public Property Enabled As Boolean = True
     End Class
 
     Public Class ListToolItemsCollection
@@ -548,6 +602,13 @@ Namespace Infragistics.Win.UltraWinToolbars
                 SelectedItemIndex = If(value Is Nothing, -1, ListToolItems.IndexOf(value))
             End Set
         End Property
+        Public Property DisplayCheckmark As Boolean
+        <EditorBrowsable(EditorBrowsableState.Never)>
+        Public ReadOnly Property ListToolItemsInternal As ListToolItemsCollection
+            Get
+                Return ListToolItems
+            End Get
+        End Property
     End Class
 
     Public Class MdiWindowListTool
@@ -574,6 +635,7 @@ Namespace Infragistics.Win.UltraWinToolbars
             End Set
         End Property
         Public Property DropDownArrowStyle As DropDownArrowStyle
+        Public Property ControlName As String
     End Class
 
     Public Class ControlContainerTool
@@ -646,13 +708,17 @@ Namespace Infragistics.Win.UltraWinToolbars
             MyBase.AddRange(tools)
         End Sub
 
+        Friend IsView As Boolean
+
         Protected Overrides Sub OnItemAdded(item As ToolBase)
+            If IsView Then Return
             item.m_Collection = Me
             Dim m = Manager
             If m IsNot Nothing Then m.Invalidate()
         End Sub
 
         Protected Overrides Sub OnItemRemoved(item As ToolBase)
+            If IsView Then Return
             If item.m_Collection Is Me Then item.m_Collection = Nothing
             Dim m = Manager
             If m IsNot Nothing Then m.Invalidate()
@@ -665,6 +731,7 @@ Namespace Infragistics.Win.UltraWinToolbars
             Me.Key = key
         End Sub
         Public Property AllowAllUp As Boolean = True
+        Public Property SelectedTool As ToolBase
     End Class
 
     Public Class OptionSetCollection
@@ -927,6 +994,12 @@ Namespace Infragistics.Win.UltraWinToolbars
                 Return m_Ribbon.Tabs.Where(Function(x) x.ContextualTabGroup Is Me).ToList()
             End Get
         End Property
+        Public Property CaptionAppearance As AppearanceBase = New Appearance()
+        Public ReadOnly Property Ribbon As Ribbon
+            Get
+                Return m_Ribbon
+            End Get
+        End Property
     End Class
 
     Public Class ContextualTabGroupCollection
@@ -1049,6 +1122,11 @@ Namespace Infragistics.Win.UltraWinToolbars
                 m_Manager.Invalidate()
             End Set
         End Property
+        Public ReadOnly Property ToolbarsManager As UltraToolbarsManager
+            Get
+                Return m_Manager
+            End Get
+        End Property
     End Class
 #End Region
 
@@ -1076,6 +1154,8 @@ Namespace Infragistics.Win.UltraWinToolbars
                 End Select
             End Set
         End Property
+        Public Property AlphaBlendMode As AlphaBlendMode
+        Public Property InitialResizeAreaExtent As Integer
     End Class
 
     ''' <summary>Holds the tools, toolbars and ribbon of a form; shows them as strips and raises
@@ -1152,6 +1232,10 @@ Namespace Infragistics.Win.UltraWinToolbars
 
         Friend Sub OnToolClick(e As ToolClickEventArgs)
             RaiseEvent ToolClick(Me, e)
+        End Sub
+
+        Friend Sub OnBeforeToolDropdown(e As BeforeToolDropdownEventArgs)
+            RaiseEvent BeforeToolDropdown(Me, e)
         End Sub
 
         Public Sub BeginInit() Implements ISupportInitialize.BeginInit
@@ -1294,7 +1378,11 @@ Namespace Infragistics.Win.UltraWinToolbars
                 For Each li In list.ListToolItems
                     Dim listItem = li
                     Dim mi As New ToolStripMenuItem(li.Text) With {.Checked = li.Checked, .Image = TryCast(li.Appearance.Image, Image)}
-                    AddHandler mi.Click, Sub() RaiseEvent ToolClick(Me, New ToolClickEventArgs(tool, listItem))
+                    AddHandler mi.Click, Sub()
+                                             Dim args As New ToolClickEventArgs(tool, listItem)
+                                             tool.RaiseToolClick(args)
+                                             RaiseEvent ToolClick(Me, args)
+                                         End Sub
                     items.Add(mi)
                 Next
                 Return
@@ -1324,6 +1412,8 @@ Namespace Infragistics.Win.UltraWinToolbars
                 FillDropDown(dd, root)
                 AddHandler dd.DropDownOpening, Sub()
                                                    Dim e As New BeforeToolDropdownEventArgs(tool)
+                                                   Dim p = TryCast(root, PopupMenuTool)
+                                                   If p IsNot Nothing Then p.RaiseBeforeToolDropdown(e)
                                                    RaiseEvent BeforeToolDropdown(Me, e)
                                                    FillDropDown(dd, root)
                                                End Sub
@@ -1363,7 +1453,10 @@ Namespace Infragistics.Win.UltraWinToolbars
                     Return
                 End If
             End If
-            RaiseEvent ToolClick(Me, New ToolClickEventArgs(tool, Nothing))
+            Dim args As New ToolClickEventArgs(tool, Nothing)
+            tool.RaiseToolClick(args)
+            If root IsNot tool Then root.RaiseToolClick(args)
+            RaiseEvent ToolClick(Me, args)
         End Sub
 
         Private Sub FillDropDown(dd As ToolStripDropDownItem, root As ToolBase)
@@ -1407,6 +1500,7 @@ Namespace Infragistics.Win.UltraWinToolbars
             Dim popup = TryCast(Tools(key), PopupMenuTool)
             If popup Is Nothing Then Return Nothing
             Dim e As New BeforeToolDropdownEventArgs(popup)
+            popup.RaiseBeforeToolDropdown(e)
             RaiseEvent BeforeToolDropdown(Me, e)
             If e.Cancel Then Return Nothing
             Dim menu As New ContextMenuStrip()
@@ -1441,7 +1535,27 @@ Namespace Infragistics.Win.UltraWinToolbars
             m_ContextMenus.TryGetValue(control, k)
             Return k
         End Function
+        Public Property AlphaBlendMode As AlphaBlendMode
+        Public Property AlwaysShowMenusExpanded As DefaultableBoolean
+        Public Property Visible As Boolean = True
+        Public Sub SaveComponentSettings()
+        End Sub
+        Public Sub LoadComponentSettings()
+        End Sub
+        Public Sub Customize()
+        End Sub
     End Class
 #End Region
 
+End Namespace
+
+Namespace Infragistics.Win.UltraWinToolbars
+    ''' <summary>The element of a menu item (the stand-in shows menu items as strip items).</summary>
+    Public Class PopupMenuItemUIElement
+        Inherits UIElement
+        Public Sub New(parent As UIElement, menuItemContext As Object)
+            MyBase.New(parent)
+            PrimaryContext = menuItemContext
+        End Sub
+    End Class
 End Namespace
