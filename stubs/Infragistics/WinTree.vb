@@ -13,6 +13,7 @@ Namespace Infragistics.Win.UltraWinTree
         Windows7
         Office2007
         Office2010
+        WindowsAtLeastXP
     End Enum
     Public Enum SelectType
         [Default]
@@ -54,6 +55,13 @@ Namespace Infragistics.Win.UltraWinTree
         None
         ResizeAllColumns
         ExtendLastColumn
+    End Enum
+    Public Enum ColumnAutoSizeMode
+        None
+        VisibleNodes
+        AllNodes
+        AllNodesWithDescendants
+        Header
     End Enum
     Public Enum TipStyleNode
         [Default]
@@ -357,7 +365,7 @@ Namespace Infragistics.Win.UltraWinTree
         Public Property AllowCellEdit As Integer
         Public Property LabelPosition As Integer
         Public Property NodeTextColumn As UltraTreeNodeColumn
-        Public Property ColumnAutoSizeMode As Integer
+        Public Property ColumnAutoSizeMode As ColumnAutoSizeMode
         Public Property CellWrapText As DefaultableBoolean
         Public Property AllowColMoving As Integer
         Public Property AllowSorting As DefaultableBoolean
@@ -412,6 +420,8 @@ Namespace Infragistics.Win.UltraWinTree
         Public Function BeginEdit() As Boolean
             Return EnterEditMode()
         End Function
+        Public Sub EndEdit(cancel As Boolean)
+        End Sub
     End Class
 
     Public Class CellsCollection
