@@ -1,0 +1,609 @@
+' Stand-in for Infragistics.Win.UltraWinSchedule (the commercial Infragistics schedule controls):
+' the called members only. The calendar info holds the appointments and the selected days; the
+' day view draws the selected days in time slots with their appointments, the month views show
+' months (days with appointments in bold) and select days.
+Imports System.ComponentModel
+Imports Infragistics.Shared
+
+Namespace Infragistics.Win.UltraWinSchedule
+
+#Region "Enumerations"
+    Public Enum ViewStyle
+        [Default]
+        Standard
+        Office2003
+        Office2007
+        MicrosoftOutlook2003
+        Office2010
+    End Enum
+    Public Enum TimeSlotInterval
+        OneMinute = 1
+        TwoMinutes = 2
+        FiveMinutes = 5
+        SixMinutes = 6
+        TenMinutes = 10
+        FifteenMinutes = 15
+        ThirtyMinutes = 30
+        SixtyMinutes = 60
+    End Enum
+    Public Enum TimeSlotDescriptorLabelStyle
+        [Default]
+        ShowStart
+        ShowStartAndEnd
+        ShowOnlyAM_PM
+    End Enum
+    Public Enum UltraDayViewAction
+        None
+        ExitEditMode
+        EnterEditMode
+        DeleteSelectedAppointments
+        FirstTimeSlotOfDay
+        LastTimeSlotOfDay
+        NextTimeSlot
+        PreviousTimeSlot
+    End Enum
+    Public Enum UltraCalendarAction
+        None
+    End Enum
+#End Region
+
+#Region "Appointments"
+    ''' <summary>An appointment: a subject over a span of time.</summary>
+    Public Class Appointment
+        Inherits KeyedSubObjectBase
+        Friend m_Info As UltraCalendarInfo
+        Public Sub New()
+        End Sub
+        Public Sub New(startDateTime As Date, endDateTime As Date)
+            Me.StartDateTime = startDateTime
+            Me.EndDateTime = endDateTime
+        End Sub
+        Public Overridable Property StartDateTime As Date
+        Public Overridable Property EndDateTime As Date
+        Public Overridable Property Subject As String
+        Public Property Description As String
+        Public Property Location As String
+        Public Property AllDayEvent As Boolean
+        Public Property Locked As Boolean
+        Public Property Visible As Boolean = True
+        Public Property BarColor As Color
+        Public Property Appearance As AppearanceBase = New Appearance()
+        Public Property OwnerKey As String
+        Public Property DataKey As Object
+        Public ReadOnly Property CalendarInfo As UltraCalendarInfo
+            Get
+                Return m_Info
+            End Get
+        End Property
+        Public Property IsSelected As Boolean
+            Get
+                Return m_Info IsNot Nothing AndAlso m_Info.SelectedAppointments.Contains(Me)
+            End Get
+            Set(value As Boolean)
+                If m_Info Is Nothing Then Return
+                If value AndAlso Not m_Info.SelectedAppointments.Contains(Me) Then m_Info.SelectedAppointments.Add(Me)
+                If Not value Then m_Info.SelectedAppointments.Remove(Me)
+            End Set
+        End Property
+        Public ReadOnly Property Duration As TimeSpan
+            Get
+                Return EndDateTime - StartDateTime
+            End Get
+        End Property
+        Friend Function Overlaps(start As Date, [end] As Date) As Boolean
+            If AllDayEvent Then Return StartDateTime.Date < [end] AndAlso EndDateTime.Date.AddDays(1) > start
+            Return StartDateTime < [end] AndAlso EndDateTime > start OrElse (StartDateTime = EndDateTime AndAlso StartDateTime >= start AndAlso StartDateTime < [end])
+        End Function
+    End Class
+
+    Public Class AppointmentsCollection
+        Inherits KeyedSubObjectsCollectionBase(Of Appointment)
+        Private ReadOnly m_Info As UltraCalendarInfo
+        Friend Sub New(info As UltraCalendarInfo)
+            m_Info = info
+        End Sub
+        Public Overloads Function Add(startDateTime As Date, subject As String) As Appointment
+            Return Add(startDateTime, startDateTime, subject)
+        End Function
+        Public Overloads Function Add(startDateTime As Date, endDateTime As Date, subject As String) As Appointment
+            Dim a As New Appointment(startDateTime, endDateTime) With {.Subject = subject}
+            Add(a)
+            Return a
+        End Function
+        Protected Overrides Sub InsertItem(index As Integer, item As Appointment)
+            item.m_Info = m_Info
+            MyBase.InsertItem(index, item)
+        End Sub
+        Protected Overrides Sub RemoveItem(index As Integer)
+            Dim item = Me(index)
+            Dim e As New CancelableAppointmentEventArgs(item)
+            If m_Info IsNot Nothing Then m_Info.OnBeforeAppointmentRemoved(e)
+            If e.Cancel Then Return
+            MyBase.RemoveItem(index)
+        End Sub
+        Protected Overrides Sub OnItemAdded(item As Appointment)
+            If m_Info IsNot Nothing Then m_Info.OnAfterAppointmentAdded(item)
+        End Sub
+        Protected Overrides Sub OnItemRemoved(item As Appointment)
+            If m_Info IsNot Nothing Then m_Info.OnAfterAppointmentRemoved(item)
+        End Sub
+    End Class
+
+    Public Class SelectedAppointmentsCollection
+        Inherits System.Collections.ObjectModel.Collection(Of Appointment)
+        Private ReadOnly m_Info As UltraCalendarInfo
+        Friend Sub New(info As UltraCalendarInfo)
+            m_Info = info
+        End Sub
+        Public Sub AddRange(items As IEnumerable(Of Appointment))
+            For Each i In items : Add(i) : Next
+        End Sub
+        Public ReadOnly Property All As Object()
+            Get
+                Return Me.Cast(Of Object).ToArray()
+            End Get
+        End Property
+        Protected Overrides Sub InsertItem(index As Integer, item As Appointment)
+            MyBase.InsertItem(index, item)
+            m_Info.OnAfterSelectedAppointmentsChange()
+        End Sub
+        Protected Overrides Sub RemoveItem(index As Integer)
+            MyBase.RemoveItem(index)
+            m_Info.OnAfterSelectedAppointmentsChange()
+        End Sub
+        Protected Overrides Sub ClearItems()
+            If Count = 0 Then Return
+            MyBase.ClearItems()
+            m_Info.OnAfterSelectedAppointmentsChange()
+        End Sub
+    End Class
+
+    Public Class Holiday
+        Inherits KeyedSubObjectBase
+        Public Sub New()
+        End Sub
+        Public Sub New(startDate As Date, subject As String)
+            Me.StartDate = startDate
+            Me.EndDate = startDate
+            Me.Subject = subject
+        End Sub
+        Public Property StartDate As Date
+        Public Property EndDate As Date
+        Public Property Subject As String
+        Public Property Description As String
+        Public Property Appearance As AppearanceBase = New Appearance()
+    End Class
+
+    Public Class HolidaysCollection
+        Inherits KeyedSubObjectsCollectionBase(Of Holiday)
+        Public Overloads Function Add(startDate As Date, subject As String) As Holiday
+            Dim h As New Holiday(startDate, subject)
+            Add(h)
+            Return h
+        End Function
+    End Class
+
+    Public Class Owner
+        Inherits KeyedSubObjectBase
+        Public Property Name As String
+    End Class
+#End Region
+
+#Region "Days and months"
+    ''' <summary>A day of the calendar.</summary>
+    Public Class Day
+        Friend ReadOnly m_Info As UltraCalendarInfo
+        Friend Sub New(info As UltraCalendarInfo, [date] As Date)
+            m_Info = info
+            Me.Date = [date].Date
+        End Sub
+        Public ReadOnly Property [Date] As Date
+        Public ReadOnly Property DayOfWeek As DayOfWeek
+            Get
+                Return Me.Date.DayOfWeek
+            End Get
+        End Property
+        Public ReadOnly Property DayNumber As Integer
+            Get
+                Return Me.Date.Day
+            End Get
+        End Property
+        Public ReadOnly Property Month As Month
+            Get
+                Return New Month(m_Info, Me.Date.Year, Me.Date.Month)
+            End Get
+        End Property
+        ''' <summary>The appointments touching this day.</summary>
+        Public ReadOnly Property Appointments As List(Of Appointment)
+            Get
+                Return m_Info.GetAppointmentsInRange(Me.Date, Me.Date.AddDays(1))
+            End Get
+        End Property
+        Public ReadOnly Property Holidays As List(Of Holiday)
+            Get
+                Return m_Info.Holidays.Where(Function(h) h.StartDate.Date <= Me.Date AndAlso h.EndDate.Date >= Me.Date).ToList()
+            End Get
+        End Property
+        Public Property Selected As Boolean
+            Get
+                Return m_Info.SelectedDateRanges.Contains(Me.Date)
+            End Get
+            Set(value As Boolean)
+                If value Then m_Info.SelectedDateRanges.Add(Me.Date) Else m_Info.SelectedDateRanges.Remove(Me.Date)
+            End Set
+        End Property
+        Public Property Activated As Boolean
+            Get
+                Return m_Info.ActiveDay IsNot Nothing AndAlso m_Info.ActiveDay.Date = Me.Date
+            End Get
+            Set(value As Boolean)
+                If value Then m_Info.ActiveDay = Me
+            End Set
+        End Property
+        Public ReadOnly Property IsWorkDay As Boolean
+            Get
+                Return DayOfWeek <> DayOfWeek.Saturday AndAlso DayOfWeek <> DayOfWeek.Sunday
+            End Get
+        End Property
+        Public Property Appearance As AppearanceBase = New Appearance()
+        Public Overrides Function Equals(obj As Object) As Boolean
+            Dim d = TryCast(obj, Day)
+            Return d IsNot Nothing AndAlso d.Date = Me.Date
+        End Function
+        Public Overrides Function GetHashCode() As Integer
+            Return Me.Date.GetHashCode()
+        End Function
+        Public Overrides Function ToString() As String
+            Return Me.Date.ToShortDateString()
+        End Function
+    End Class
+
+    Public Class Month
+        Private ReadOnly m_Info As UltraCalendarInfo
+        Friend Sub New(info As UltraCalendarInfo, year As Integer, month As Integer)
+            m_Info = info
+            Me.YearNumber = year
+            Me.MonthNumber = month
+        End Sub
+        Public ReadOnly Property MonthNumber As Integer
+        Public ReadOnly Property YearNumber As Integer
+        Public ReadOnly Property FirstDay As Day
+            Get
+                Return m_Info.GetDay(New Date(YearNumber, MonthNumber, 1), True)
+            End Get
+        End Property
+        Public ReadOnly Property LastDay As Day
+            Get
+                Return m_Info.GetDay(New Date(YearNumber, MonthNumber, Date.DaysInMonth(YearNumber, MonthNumber)), True)
+            End Get
+        End Property
+        Public ReadOnly Property DaysInMonth As Integer
+            Get
+                Return Date.DaysInMonth(YearNumber, MonthNumber)
+            End Get
+        End Property
+        Public ReadOnly Property Days As List(Of Day)
+            Get
+                Return Enumerable.Range(1, DaysInMonth).Select(Function(d) m_Info.GetDay(New Date(YearNumber, MonthNumber, d), True)).ToList()
+            End Get
+        End Property
+        Public ReadOnly Property LongDescription As String
+            Get
+                Return New Date(YearNumber, MonthNumber, 1).ToString("MMMM yyyy")
+            End Get
+        End Property
+        Public Overrides Function ToString() As String
+            Return LongDescription
+        End Function
+    End Class
+
+    Public Class VisibleDay
+        Public Sub New(day As Day)
+            Me.Day = day
+        End Sub
+        Public ReadOnly Property Day As Day
+        Public ReadOnly Property [Date] As Date
+            Get
+                Return Day.Date
+            End Get
+        End Property
+    End Class
+
+    Public Class VisibleMonth
+        Public Sub New(month As Month)
+            Me.Month = month
+        End Sub
+        Public ReadOnly Property Month As Month
+    End Class
+
+    ''' <summary>The selected days, kept as a sorted set of dates.</summary>
+    Public Class SelectedDateRanges
+        Private ReadOnly m_Info As UltraCalendarInfo
+        Private ReadOnly m_Dates As New SortedSet(Of Date)
+        Friend Sub New(info As UltraCalendarInfo)
+            m_Info = info
+        End Sub
+        Public Sub Add([date] As Date)
+            Add([date], [date])
+        End Sub
+        Public Sub Add(startDate As Date, endDate As Date)
+            Dim e As New CancelEventArgs()
+            m_Info.OnBeforeSelectedDateRangeChange(e)
+            If e.Cancel Then Return
+            Dim d = startDate.Date
+            While d <= endDate.Date
+                m_Dates.Add(d)
+                d = d.AddDays(1)
+            End While
+            m_Info.OnAfterSelectedDateRangeChange()
+        End Sub
+        Public Sub Add(startDate As Date, endDate As Date, clearExisting As Boolean)
+            If clearExisting Then m_Dates.Clear()
+            Add(startDate, endDate)
+        End Sub
+        Public Sub Remove([date] As Date)
+            If m_Dates.Remove([date].Date) Then m_Info.OnAfterSelectedDateRangeChange()
+        End Sub
+        Public Sub Clear()
+            If m_Dates.Count = 0 Then Return
+            Dim e As New CancelEventArgs()
+            m_Info.OnBeforeSelectedDateRangeChange(e)
+            If e.Cancel Then Return
+            m_Dates.Clear()
+            m_Info.OnAfterSelectedDateRangeChange()
+        End Sub
+        Public Function Contains([date] As Date) As Boolean
+            Return m_Dates.Contains([date].Date)
+        End Function
+        Public ReadOnly Property SelectedDaysCount As Integer
+            Get
+                Return m_Dates.Count
+            End Get
+        End Property
+        Public ReadOnly Property Count As Integer
+            Get
+                Return m_Dates.Count
+            End Get
+        End Property
+        Public ReadOnly Property Dates As List(Of Date)
+            Get
+                Return m_Dates.ToList()
+            End Get
+        End Property
+    End Class
+#End Region
+
+#Region "Events"
+    Public Class AppointmentEventArgs
+        Inherits EventArgs
+        Public Sub New(appointment As Appointment)
+            Me.Appointment = appointment
+        End Sub
+        Public ReadOnly Property Appointment As Appointment
+    End Class
+    Public Delegate Sub AppointmentEventHandler(sender As Object, e As AppointmentEventArgs)
+
+    Public Class CancelableAppointmentEventArgs
+        Inherits CancelEventArgs
+        Public Sub New(appointment As Appointment)
+            Me.Appointment = appointment
+        End Sub
+        Public ReadOnly Property Appointment As Appointment
+    End Class
+    Public Delegate Sub CancelableAppointmentEventHandler(sender As Object, e As CancelableAppointmentEventArgs)
+
+    Public Class BeforeAppointmentsDeletedEventArgs
+        Inherits CancelEventArgs
+        Public Property DisplayPromptMsg As Boolean = True
+    End Class
+    Public Delegate Sub BeforeAppointmentsDeletedEventHandler(sender As Object, e As BeforeAppointmentsDeletedEventArgs)
+
+    Public Class AfterAppointmentsMovedEventArgs
+        Inherits EventArgs
+    End Class
+    Public Delegate Sub AfterAppointmentsMovedEventHandler(sender As Object, e As AfterAppointmentsMovedEventArgs)
+
+    Public Class DisplayAppointmentDialogEventArgs
+        Inherits CancelEventArgs
+        Public Sub New(appointment As Appointment, isExistingAppointment As Boolean)
+            Me.Appointment = appointment
+            Me.IsExistingAppointment = isExistingAppointment
+        End Sub
+        Public ReadOnly Property Appointment As Appointment
+        Public ReadOnly Property IsExistingAppointment As Boolean
+    End Class
+    Public Delegate Sub DisplayAppointmentDialogEventHandler(sender As Object, e As DisplayAppointmentDialogEventArgs)
+
+    Public Class ErrorEventArgs
+        Inherits EventArgs
+        Public Property ErrorText As String
+        Public Property DisplayErrorMessage As Boolean
+    End Class
+    Public Delegate Sub ErrorEventHandler(sender As Object, e As ErrorEventArgs)
+
+    Public Class BeforeSelectedDateRangeChangeEventArgs
+        Inherits CancelEventArgs
+    End Class
+    Public Delegate Sub BeforeSelectedDateRangeChangeEventHandler(sender As Object, e As BeforeSelectedDateRangeChangeEventArgs)
+
+    Public Class BeforeSelectedHolidaysEventArgs
+        Inherits CancelEventArgs
+    End Class
+    Public Delegate Sub BeforeSelectedHolidaysEventHandler(sender As Object, e As BeforeSelectedHolidaysEventArgs)
+#End Region
+
+#Region "Calendar info and look"
+    Public Class DataBindings
+        Public Property BindingContextControl As Control
+        Public Property DataSource As Object
+        Public Property DataMember As String
+    End Class
+
+    ''' <summary>The appointments, holidays and selected days the schedule controls share.</summary>
+    Public Class UltraCalendarInfo
+        Inherits Component
+        Private m_ActiveDay As Day
+
+        Public Sub New()
+            Appointments = New AppointmentsCollection(Me)
+            SelectedAppointments = New SelectedAppointmentsCollection(Me)
+            SelectedDateRanges = New SelectedDateRanges(Me)
+        End Sub
+        Public Sub New(container As IContainer)
+            Me.New()
+            If container IsNot Nothing Then container.Add(Me)
+        End Sub
+
+        Public ReadOnly Property Appointments As AppointmentsCollection
+        Public ReadOnly Property SelectedAppointments As SelectedAppointmentsCollection
+        Public ReadOnly Property SelectedDateRanges As SelectedDateRanges
+        Public ReadOnly Property Holidays As New HolidaysCollection()
+        Public ReadOnly Property Owners As New KeyedSubObjectsCollectionBase(Of Owner)
+        Public Property MaxSelectedDays As Integer = 7
+        Public Property FirstDayOfWeek As DayOfWeek = Globalization.CultureInfo.CurrentCulture.DateTimeFormat.FirstDayOfWeek
+        Public Property AllowAllDayEvents As Boolean = True
+        Public Property AllowRecurringAppointments As Boolean
+        Public Property DataBindingsForAppointments As New DataBindings()
+        Public Property DataBindingsForOwners As New DataBindings()
+        Public Property MinDate As Date = New Date(1900, 1, 1)
+        Public Property MaxDate As Date = New Date(2100, 12, 31)
+
+        Public Event AfterAppointmentAdded As AppointmentEventHandler
+        Public Event BeforeAppointmentRemoved As CancelableAppointmentEventHandler
+        Public Event AfterAppointmentRemoved As AppointmentEventHandler
+        Public Event AfterSelectedAppointmentsChange As EventHandler
+        Public Event BeforeDisplayAppointmentDialog As DisplayAppointmentDialogEventHandler
+        Public Event BeforeSelectedDateRangeChange As BeforeSelectedDateRangeChangeEventHandler
+        Public Event AfterSelectedDateRangeChange As EventHandler
+        Public Event BeforeSelectedHolidaysChange As BeforeSelectedHolidaysEventHandler
+        Public Event AfterActiveDayChanged As EventHandler
+        Public Event AppointmentDataError As ErrorEventHandler
+        Public Event OwnerDataError As ErrorEventHandler
+        Public Event ProjectDataError As ErrorEventHandler
+        Public Event TaskDataError As ErrorEventHandler
+        Friend Event Changed As EventHandler
+
+        Public Property ActiveDay As Day
+            Get
+                If m_ActiveDay Is Nothing Then m_ActiveDay = GetDay(Date.Today, True)
+                Return m_ActiveDay
+            End Get
+            Set(value As Day)
+                m_ActiveDay = value
+                RaiseEvent AfterActiveDayChanged(Me, EventArgs.Empty)
+                RaiseEvent Changed(Me, EventArgs.Empty)
+            End Set
+        End Property
+
+        Public Function GetDay([date] As Date, createIfNotExists As Boolean) As Day
+            Return New Day(Me, [date])
+        End Function
+
+        Public Function GetDateForFirstDayOfWeek([date] As Date) As Date
+            Dim d = [date].Date
+            While d.DayOfWeek <> FirstDayOfWeek
+                d = d.AddDays(-1)
+            End While
+            Return d
+        End Function
+
+        ''' <summary>The appointments that touch the span, by start time.</summary>
+        Public Function GetAppointmentsInRange(startDate As Date, endDate As Date) As List(Of Appointment)
+            If endDate <= startDate Then endDate = startDate.Date.AddDays(1)
+            Return Appointments.Where(Function(a) a.Overlaps(startDate, endDate)).OrderBy(Function(a) a.StartDateTime).ToList()
+        End Function
+
+        Public Function IsDaySelected([date] As Date) As Boolean
+            Return SelectedDateRanges.Contains([date])
+        End Function
+
+        Friend Sub OnAfterAppointmentAdded(a As Appointment)
+            RaiseEvent AfterAppointmentAdded(Me, New AppointmentEventArgs(a))
+            RaiseEvent Changed(Me, EventArgs.Empty)
+        End Sub
+        Friend Sub OnBeforeAppointmentRemoved(e As CancelableAppointmentEventArgs)
+            RaiseEvent BeforeAppointmentRemoved(Me, e)
+        End Sub
+        Friend Sub OnAfterAppointmentRemoved(a As Appointment)
+            SelectedAppointments.Remove(a)
+            RaiseEvent AfterAppointmentRemoved(Me, New AppointmentEventArgs(a))
+            RaiseEvent Changed(Me, EventArgs.Empty)
+        End Sub
+        Friend Sub OnAfterSelectedAppointmentsChange()
+            RaiseEvent AfterSelectedAppointmentsChange(Me, EventArgs.Empty)
+            RaiseEvent Changed(Me, EventArgs.Empty)
+        End Sub
+        Friend Sub OnBeforeSelectedDateRangeChange(e As CancelEventArgs)
+            Dim args As New BeforeSelectedDateRangeChangeEventArgs()
+            RaiseEvent BeforeSelectedDateRangeChange(Me, args)
+            e.Cancel = args.Cancel
+        End Sub
+        Friend Sub OnAfterSelectedDateRangeChange()
+            RaiseEvent AfterSelectedDateRangeChange(Me, EventArgs.Empty)
+            RaiseEvent Changed(Me, EventArgs.Empty)
+        End Sub
+        Friend Function OnBeforeDisplayAppointmentDialog(a As Appointment, existing As Boolean) As Boolean
+            Dim e As New DisplayAppointmentDialogEventArgs(a, existing)
+            RaiseEvent BeforeDisplayAppointmentDialog(Me, e)
+            Return Not e.Cancel
+        End Function
+    End Class
+
+    Public Class UltraCalendarLook
+        Inherits Component
+        Public Sub New()
+        End Sub
+        Public Sub New(container As IContainer)
+            If container IsNot Nothing Then container.Add(Me)
+        End Sub
+        Public Property ViewStyle As ViewStyle
+        Public Property Appearance As AppearanceBase = New Appearance()
+        Public Property AppointmentAppearance As AppearanceBase = New Appearance()
+        Public Property DayAppearance As AppearanceBase = New Appearance()
+        Public Property HolidayAppearance As AppearanceBase = New Appearance()
+        Public Property SelectedAppointmentAppearance As AppearanceBase = New Appearance()
+        Public Property TodayAppearance As AppearanceBase = New Appearance()
+        Public Property UseAppStyling As Boolean
+    End Class
+
+    ''' <summary>A schedule control bound to a calendar info, repainted when it changes.</summary>
+    Public MustInherit Class UltraScheduleControlBase
+        Inherits Control
+        Implements ISupportInitialize
+        Private m_Info As UltraCalendarInfo
+        Protected Sub New()
+            SetStyle(ControlStyles.AllPaintingInWmPaint Or ControlStyles.OptimizedDoubleBuffer Or ControlStyles.UserPaint Or ControlStyles.ResizeRedraw Or ControlStyles.Selectable, True)
+            BackColor = SystemColors.Window
+        End Sub
+        Public Property CalendarInfo As UltraCalendarInfo
+            Get
+                If m_Info Is Nothing Then CalendarInfo = New UltraCalendarInfo()
+                Return m_Info
+            End Get
+            Set(value As UltraCalendarInfo)
+                If m_Info IsNot Nothing Then RemoveHandler m_Info.Changed, AddressOf InfoChanged
+                m_Info = value
+                If value IsNot Nothing Then AddHandler value.Changed, AddressOf InfoChanged
+                Invalidate()
+            End Set
+        End Property
+        Public Property CalendarLook As UltraCalendarLook
+        Public Property Appearance As AppearanceBase = New Appearance()
+        Public Property BorderStyle As UIElementBorderStyle
+        Public Property UseAppStyling As Boolean
+        Public Property CreationFilter As IUIElementCreationFilter
+        Public Property DrawFilter As IUIElementDrawFilter
+        Private Sub InfoChanged(sender As Object, e As EventArgs)
+            OnCalendarInfoChanged()
+            Invalidate()
+        End Sub
+        Protected Overridable Sub OnCalendarInfoChanged()
+        End Sub
+        Public Sub BeginInit() Implements ISupportInitialize.BeginInit
+        End Sub
+        Public Sub EndInit() Implements ISupportInitialize.EndInit
+        End Sub
+    End Class
+#End Region
+
+End Namespace
