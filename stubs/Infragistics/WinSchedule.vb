@@ -309,12 +309,6 @@ Namespace Infragistics.Win.UltraWinSchedule
         End Property
     End Class
 
-    Public Class VisibleMonth
-        Public Sub New(month As Month)
-            Me.Month = month
-        End Sub
-        Public ReadOnly Property Month As Month
-    End Class
 
     ''' <summary>The selected days, kept as a sorted set of dates.</summary>
     Public Class SelectedDateRanges
