@@ -402,6 +402,8 @@ Namespace Infragistics.Win
 
 #Region "Value lists"
     Public Interface IValueList
+        Function GetValue(text As String, ByRef index As Integer) As Object
+        Function GetText(dataValue As Object, ByRef index As Integer) As String
     End Interface
 
     ''' <summary>One entry of a value list: a data value and the text shown for it.</summary>
@@ -490,6 +492,29 @@ Namespace Infragistics.Win
         Public Property MaxDropDownItems As Integer = 8
         Public Property SelectedIndex As Integer = -1
         Public Property Appearance As AppearanceBase = New Appearance()
+        Public Property SelectedItem As ValueListItem
+            Get
+                If SelectedIndex < 0 OrElse SelectedIndex >= ValueListItems.Count Then Return Nothing
+                Return ValueListItems(SelectedIndex)
+            End Get
+            Set(value As ValueListItem)
+                SelectedIndex = If(value Is Nothing, -1, ValueListItems.IndexOf(value))
+            End Set
+        End Property
+        ' The data value of the item showing the text (index -1 and Nothing when none does).
+        Public Function GetValue(text As String, ByRef index As Integer) As Object Implements IValueList.GetValue
+            index = FindStringExact(text)
+            Return If(index < 0, Nothing, ValueListItems(index).DataValue)
+        End Function
+        ' The text of the item holding the data value (index -1 and Nothing when none does).
+        Public Function GetText(dataValue As Object, ByRef index As Integer) As String
+            Dim item = ValueListItems.ValueListItemFromValue(dataValue)
+            index = If(item Is Nothing, -1, ValueListItems.IndexOf(item))
+            Return If(item Is Nothing, Nothing, item.DisplayText)
+        End Function
+        Private Function GetText1(dataValue As Object, ByRef index As Integer) As String Implements IValueList.GetText
+            Return GetText(dataValue, index)
+        End Function
         Public Function FindByDataValue(value As Object) As ValueListItem
             Return ValueListItems.ValueListItemFromValue(value)
         End Function
@@ -799,8 +824,12 @@ Namespace Infragistics.Win
         End Property
         Public Overridable Function ExitEditMode(forceExit As Boolean, applyChanges As Boolean) As Boolean
             IsInEditMode = False
+            OnAfterExitEditMode()
             Return True
         End Function
+        Protected Overridable Sub OnAfterExitEditMode()
+            RaiseEvent AfterExitEditMode(Me, EventArgs.Empty)
+        End Sub
         Public Event ValueChanged As EventHandler
         Public Event BeforeEnterEditMode As CancelEventHandler
         Public Event AfterEnterEditMode As EventHandler
@@ -821,8 +850,66 @@ Namespace Infragistics.Win
             MyBase.New(owner)
         End Sub
         Public Property SelectionStart As Integer
+            Get
+                Return SelectionStartInternal
+            End Get
+            Set(value As Integer)
+                SelectionStartInternal = value
+            End Set
+        End Property
         Public Property SelectionLength As Integer
+            Get
+                Return SelectionLengthInternal
+            End Get
+            Set(value As Integer)
+                SelectionLengthInternal = value
+            End Set
+        End Property
         Public Property SelectedText As String
+            Get
+                Return SelectedTextInternal
+            End Get
+            Set(value As String)
+                SelectedTextInternal = value
+            End Set
+        End Property
+        Private m_SelectionStart As Integer
+        Private m_SelectionLength As Integer
+        Protected Overridable Property SelectionStartInternal As Integer
+            Get
+                Return m_SelectionStart
+            End Get
+            Set(value As Integer)
+                m_SelectionStart = value
+            End Set
+        End Property
+        Protected Overridable Property SelectionLengthInternal As Integer
+            Get
+                Return m_SelectionLength
+            End Get
+            Set(value As Integer)
+                m_SelectionLength = value
+            End Set
+        End Property
+        Protected Overridable Property SelectedTextInternal As String
+            Get
+                Dim s = CurrentEditText
+                Dim start = Math.Min(Math.Max(0, m_SelectionStart), s.Length)
+                Return s.Substring(start, Math.Min(Math.Max(0, m_SelectionLength), s.Length - start))
+            End Get
+            Set(value As String)
+                Dim s = CurrentEditText
+                Dim start = Math.Min(Math.Max(0, m_SelectionStart), s.Length)
+                Dim len = Math.Min(Math.Max(0, m_SelectionLength), s.Length - start)
+                CurrentEditText = s.Substring(0, start) & value & s.Substring(start + len)
+                m_SelectionLength = If(value, String.Empty).Length
+            End Set
+        End Property
+        Protected Overridable ReadOnly Property HasOwnDefaultContextMenu As Boolean
+            Get
+                Return False
+            End Get
+        End Property
         Public Sub SelectAll()
             SelectionStart = 0
             SelectionLength = CurrentEditText.Length
@@ -837,6 +924,7 @@ Namespace Infragistics.Win
             MyBase.New(owner)
         End Sub
         Public Property DropDownStyle As DropDownStyle
+        Public Property ButtonDisplayStyle As ButtonDisplayStyle
         Public Property SelectedIndex As Integer = -1
         Public Property IsDroppedDown As Boolean
         Public Overridable Function DropDown() As Boolean

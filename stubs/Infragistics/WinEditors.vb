@@ -336,6 +336,12 @@ Namespace Infragistics.Win.UltraWinEditors
         End Sub
         Public Sub EndInit() Implements ISupportInitialize.EndInit
         End Sub
+        Public Property SpinIncrement As New Infragistics.Shared.DateTimeIncrement()
+        Public Property SpinWrap As Boolean
+        Public Property NullText As String
+        Public Property ShowInkButton As ShowInkButton
+        Public Property SelectionStart As Integer
+        Public Property SelectionLength As Integer
     End Class
 
     ''' <summary>A picture box whose image may be given as an Image or an object.</summary>

@@ -46,6 +46,10 @@ Namespace Infragistics.Win.UltraWinListView
         Public Property HeaderAppearance As AppearanceBase = New Appearance()
         Public Property SubItemAppearance As AppearanceBase = New Appearance()
         Public Property Format As String
+        Public Property NullText As String
+        Public Property ShowSortIndicators As DefaultableBoolean
+        Public Property VisibleInTilesView As DefaultableBoolean
+        Public Property VisibleInToolTip As DefaultableBoolean
     End Class
 
     Public Class UltraListViewMainColumn
@@ -374,6 +378,11 @@ Namespace Infragistics.Win.UltraWinListView
             m_Initializing = False
             Rebuild()
         End Sub
+        Public ReadOnly Property GroupHeaderMargins As New Infragistics.Win.Misc.GroupBoxContentPadding()
+        Public Function GroupFromPoint(point As Point) As UltraListViewGroup
+            Dim i = ItemFromPoint(point)
+            Return If(i Is Nothing, Nothing, i.Group)
+        End Function
     End Class
 
 End Namespace

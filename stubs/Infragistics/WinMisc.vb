@@ -171,6 +171,7 @@ Namespace Infragistics.Win.Misc
         Public Property ExpansionIndicator As Integer
         Public Property SupportThemes As Boolean
         Public Property CaptionAlignment As Integer
+        Public ReadOnly Property ContentPadding As New GroupBoxContentPadding()
     End Class
 
     ''' <summary>Shows a control as a popup.</summary>
@@ -257,4 +258,16 @@ Namespace Infragistics.Win.Misc
         End Sub
     End Class
 
+End Namespace
+
+Namespace Infragistics.Win.Misc
+    Public Class GroupBoxContentPadding
+        Public Property Left As Integer
+        Public Property Top As Integer
+        Public Property Right As Integer
+        Public Property Bottom As Integer
+        Public Overrides Function ToString() As String
+            Return String.Format("{0}, {1}, {2}, {3}", Left, Top, Right, Bottom)
+        End Function
+    End Class
 End Namespace

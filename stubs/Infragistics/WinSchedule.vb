@@ -31,11 +31,14 @@ Namespace Infragistics.Win.UltraWinSchedule
         ShowStart
         ShowStartAndEnd
         ShowOnlyAM_PM
+        TwentyFourHour
+        TwelveHourHalfDay
     End Enum
     Public Enum UltraDayViewAction
         None
         ExitEditMode
         EnterEditMode
+        BeginEditMode
         DeleteSelectedAppointments
         FirstTimeSlotOfDay
         LastTimeSlotOfDay
@@ -94,6 +97,16 @@ Namespace Infragistics.Win.UltraWinSchedule
             If AllDayEvent Then Return StartDateTime.Date < [end] AndAlso EndDateTime.Date.AddDays(1) > start
             Return StartDateTime < [end] AndAlso EndDateTime > start OrElse (StartDateTime = EndDateTime AndAlso StartDateTime >= start AndAlso StartDateTime < [end])
         End Function
+        Public ReadOnly Property Day As Day
+            Get
+                Return If(m_Info Is Nothing, Nothing, m_Info.GetDay(StartDateTime, True))
+            End Get
+        End Property
+        Protected Overridable Sub GetObjectData(info As Runtime.Serialization.SerializationInfo, context As Runtime.Serialization.StreamingContext)
+            info.AddValue("StartDateTime", StartDateTime)
+            info.AddValue("EndDateTime", EndDateTime)
+            info.AddValue("Subject", Subject)
+        End Sub
     End Class
 
     Public Class AppointmentsCollection
@@ -172,6 +185,12 @@ Namespace Infragistics.Win.UltraWinSchedule
         Public Property Subject As String
         Public Property Description As String
         Public Property Appearance As AppearanceBase = New Appearance()
+        Public Property Name As String
+        Public ReadOnly Property Day As Day
+            Get
+                Return New UltraCalendarInfo().GetDay(StartDate, True)
+            End Get
+        End Property
     End Class
 
     Public Class HolidaysCollection
@@ -256,6 +275,11 @@ Namespace Infragistics.Win.UltraWinSchedule
         Public Overrides Function ToString() As String
             Return Me.Date.ToShortDateString()
         End Function
+        Public ReadOnly Property Week As Week
+            Get
+                Return New Week(m_Info, m_Info.GetDateForFirstDayOfWeek(Me.Date))
+            End Get
+        End Property
     End Class
 
     Public Class Month
@@ -295,6 +319,11 @@ Namespace Infragistics.Win.UltraWinSchedule
         Public Overrides Function ToString() As String
             Return LongDescription
         End Function
+        Public ReadOnly Property Year As Year
+            Get
+                Return New Year(m_Info, YearNumber)
+            End Get
+        End Property
     End Class
 
     Public Class VisibleDay
@@ -311,7 +340,17 @@ Namespace Infragistics.Win.UltraWinSchedule
 
 
     ''' <summary>The selected days, kept as a sorted set of dates.</summary>
+    Public Class DateRange
+        Public Sub New(startDate As Date, endDate As Date)
+            Me.StartDate = startDate
+            Me.EndDate = endDate
+        End Sub
+        Public ReadOnly Property StartDate As Date
+        Public ReadOnly Property EndDate As Date
+    End Class
+
     Public Class SelectedDateRanges
+        Implements IEnumerable
         Private ReadOnly m_Info As UltraCalendarInfo
         Private ReadOnly m_Dates As New SortedSet(Of Date)
         Friend Sub New(info As UltraCalendarInfo)
@@ -364,6 +403,21 @@ Namespace Infragistics.Win.UltraWinSchedule
                 Return m_Dates.ToList()
             End Get
         End Property
+        ' The selected days as ranges of consecutive days.
+        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
+            Dim r As New List(Of DateRange)
+            Dim start As Date? = Nothing, last As Date = Date.MinValue
+            For Each d In m_Dates
+                If start.HasValue AndAlso d <> last.AddDays(1) Then
+                    r.Add(New DateRange(start.Value, last))
+                    start = Nothing
+                End If
+                If Not start.HasValue Then start = d
+                last = d
+            Next
+            If start.HasValue Then r.Add(New DateRange(start.Value, last))
+            Return r.GetEnumerator()
+        End Function
     End Class
 #End Region
 
@@ -394,6 +448,10 @@ Namespace Infragistics.Win.UltraWinSchedule
 
     Public Class AfterAppointmentsMovedEventArgs
         Inherits EventArgs
+        Public Sub New(appointments As Appointment())
+            Me.Appointments = appointments
+        End Sub
+        Public ReadOnly Property Appointments As Appointment()
     End Class
     Public Delegate Sub AfterAppointmentsMovedEventHandler(sender As Object, e As AfterAppointmentsMovedEventArgs)
 
@@ -422,6 +480,7 @@ Namespace Infragistics.Win.UltraWinSchedule
 
     Public Class BeforeSelectedHolidaysEventArgs
         Inherits CancelEventArgs
+        Public Property NewSelectedHolidays As New List(Of Holiday)
     End Class
     Public Delegate Sub BeforeSelectedHolidaysEventHandler(sender As Object, e As BeforeSelectedHolidaysEventArgs)
 #End Region
@@ -464,7 +523,7 @@ Namespace Infragistics.Win.UltraWinSchedule
 
         Public Event AfterAppointmentAdded As AppointmentEventHandler
         Public Event BeforeAppointmentRemoved As CancelableAppointmentEventHandler
-        Public Event AfterAppointmentRemoved As AppointmentEventHandler
+        Public Event AfterAppointmentRemoved As EventHandler
         Public Event AfterSelectedAppointmentsChange As EventHandler
         Public Event BeforeDisplayAppointmentDialog As DisplayAppointmentDialogEventHandler
         Public Event BeforeSelectedDateRangeChange As BeforeSelectedDateRangeChangeEventHandler
@@ -520,7 +579,7 @@ Namespace Infragistics.Win.UltraWinSchedule
         End Sub
         Friend Sub OnAfterAppointmentRemoved(a As Appointment)
             SelectedAppointments.Remove(a)
-            RaiseEvent AfterAppointmentRemoved(Me, New AppointmentEventArgs(a))
+            RaiseEvent AfterAppointmentRemoved(Me, EventArgs.Empty)
             RaiseEvent Changed(Me, EventArgs.Empty)
         End Sub
         Friend Sub OnAfterSelectedAppointmentsChange()
@@ -558,6 +617,7 @@ Namespace Infragistics.Win.UltraWinSchedule
         Public Property SelectedAppointmentAppearance As AppearanceBase = New Appearance()
         Public Property TodayAppearance As AppearanceBase = New Appearance()
         Public Property UseAppStyling As Boolean
+        Public Property DayHeaderAppearance As AppearanceBase = New Appearance()
     End Class
 
     ''' <summary>A schedule control bound to a calendar info, repainted when it changes.</summary>
@@ -600,4 +660,48 @@ Namespace Infragistics.Win.UltraWinSchedule
     End Class
 #End Region
 
+End Namespace
+
+Namespace Infragistics.Win.UltraWinSchedule
+    Public Class Week
+        Friend Sub New(info As UltraCalendarInfo, firstDate As Date)
+            Me.CalendarInfo = info
+            Me.FirstDate = firstDate
+        End Sub
+        Public ReadOnly Property CalendarInfo As UltraCalendarInfo
+        Public ReadOnly Property FirstDate As Date
+        Public ReadOnly Property LastDate As Date
+            Get
+                Return FirstDate.AddDays(6)
+            End Get
+        End Property
+        ''' <summary>The week of the year, counted with the calendar's first day of week.</summary>
+        Public ReadOnly Property WeekNumber As Integer
+            Get
+                Return Globalization.CultureInfo.CurrentCulture.Calendar.GetWeekOfYear(FirstDate.AddDays(3), Globalization.CalendarWeekRule.FirstFourDayWeek, CalendarInfo.FirstDayOfWeek)
+            End Get
+        End Property
+        Public Overrides Function ToString() As String
+            Return WeekNumber.ToString()
+        End Function
+    End Class
+
+    Public Class Year
+        Friend Sub New(info As UltraCalendarInfo, yearNumber As Integer)
+            Me.CalendarInfo = info
+            Me.YearNumber = yearNumber
+        End Sub
+        Public ReadOnly Property CalendarInfo As UltraCalendarInfo
+        Public ReadOnly Property YearNumber As Integer
+        Public Overrides Function Equals(obj As Object) As Boolean
+            Dim y = TryCast(obj, Year)
+            Return y IsNot Nothing AndAlso y.YearNumber = YearNumber
+        End Function
+        Public Overrides Function GetHashCode() As Integer
+            Return YearNumber
+        End Function
+        Public Overrides Function ToString() As String
+            Return YearNumber.ToString()
+        End Function
+    End Class
 End Namespace

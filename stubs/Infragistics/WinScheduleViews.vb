@@ -31,6 +31,18 @@ Namespace Infragistics.Win.UltraWinSchedule
     End Class
     Public Delegate Sub BeforeAppointmentToolTipDisplayedEventHandler(sender As Object, e As BeforeAppointmentToolTipDisplayedEventArgs)
 
+    Public Class VisibleDaysCollection
+        Inherits List(Of VisibleDay)
+        Public Sub New(days As IEnumerable(Of VisibleDay))
+            MyBase.New(days)
+        End Sub
+        Default Public Overloads ReadOnly Property Item([date] As Date) As VisibleDay
+            Get
+                Return Me.FirstOrDefault(Function(d) d.Date = [date].Date)
+            End Get
+        End Property
+    End Class
+
     ''' <summary>The selected time slots of a day view.</summary>
     Public Class SelectedTimeSlotRange
         Public Property StartDateTime As Date
@@ -90,11 +102,11 @@ Namespace Infragistics.Win.UltraWinSchedule
         Public Event BeforeAppointmentToolTipDisplayed As BeforeAppointmentToolTipDisplayedEventHandler
 
         ''' <summary>The days shown: the selected days, else the active day.</summary>
-        Public ReadOnly Property VisibleDays As List(Of VisibleDay)
+        Public ReadOnly Property VisibleDays As VisibleDaysCollection
             Get
                 Dim dates = CalendarInfo.SelectedDateRanges.Dates
                 If dates.Count = 0 Then dates = New List(Of Date) From {CalendarInfo.ActiveDay.Date}
-                Return dates.Take(Math.Max(1, MaximumVisibleDays)).Select(Function(d) New VisibleDay(CalendarInfo.GetDay(d, True))).ToList()
+                Return New VisibleDaysCollection(dates.Take(Math.Max(1, MaximumVisibleDays)).Select(Function(d) New VisibleDay(CalendarInfo.GetDay(d, True))))
             End Get
         End Property
 
