@@ -763,6 +763,17 @@ Namespace Infragistics.Win
         Public Overridable Function GetControl(ownerContext As Object) As Control
             Return Nothing
         End Function
+        Public Overridable ReadOnly Property DesignMode As Boolean
+            Get
+                Return False
+            End Get
+        End Property
+        Public Overridable Function GetEditor(ownerContext As Object) As EmbeddableEditorBase
+            Return Nothing
+        End Function
+        Public Overridable Function GetEditorElement(ownerContext As Object) As EmbeddableUIElementBase
+            Return Nothing
+        End Function
     End Class
 
     Public Class DefaultEditorOwner

@@ -97,11 +97,22 @@ Namespace Infragistics.Win.UltraWinSchedule
             If AllDayEvent Then Return StartDateTime.Date < [end] AndAlso EndDateTime.Date.AddDays(1) > start
             Return StartDateTime < [end] AndAlso EndDateTime > start OrElse (StartDateTime = EndDateTime AndAlso StartDateTime >= start AndAlso StartDateTime < [end])
         End Function
-        Public ReadOnly Property Day As Day
+        ' The day the appointment starts; setting it moves the appointment to that day, keeping its times.
+        Public Property Day As Day
             Get
                 Return If(m_Info Is Nothing, Nothing, m_Info.GetDay(StartDateTime, True))
             End Get
+            Set(value As Day)
+                Dim shift = value.Date - StartDateTime.Date
+                StartDateTime = StartDateTime.Add(shift)
+                EndDateTime = EndDateTime.Add(shift)
+            End Set
         End Property
+        Protected Sub New(info As Runtime.Serialization.SerializationInfo, context As Runtime.Serialization.StreamingContext)
+            StartDateTime = info.GetDateTime("StartDateTime")
+            EndDateTime = info.GetDateTime("EndDateTime")
+            Subject = info.GetString("Subject")
+        End Sub
         Protected Overridable Sub GetObjectData(info As Runtime.Serialization.SerializationInfo, context As Runtime.Serialization.StreamingContext)
             info.AddValue("StartDateTime", StartDateTime)
             info.AddValue("EndDateTime", EndDateTime)
@@ -340,7 +351,7 @@ Namespace Infragistics.Win.UltraWinSchedule
 
 
     ''' <summary>The selected days, kept as a sorted set of dates.</summary>
-    Public Class DateRange
+    Public Class SelectedDateRange
         Public Sub New(startDate As Date, endDate As Date)
             Me.StartDate = startDate
             Me.EndDate = endDate
@@ -405,17 +416,17 @@ Namespace Infragistics.Win.UltraWinSchedule
         End Property
         ' The selected days as ranges of consecutive days.
         Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Dim r As New List(Of DateRange)
+            Dim r As New List(Of SelectedDateRange)
             Dim start As Date? = Nothing, last As Date = Date.MinValue
             For Each d In m_Dates
                 If start.HasValue AndAlso d <> last.AddDays(1) Then
-                    r.Add(New DateRange(start.Value, last))
+                    r.Add(New SelectedDateRange(start.Value, last))
                     start = Nothing
                 End If
                 If Not start.HasValue Then start = d
                 last = d
             Next
-            If start.HasValue Then r.Add(New DateRange(start.Value, last))
+            If start.HasValue Then r.Add(New SelectedDateRange(start.Value, last))
             Return r.GetEnumerator()
         End Function
     End Class

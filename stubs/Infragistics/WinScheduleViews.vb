@@ -312,7 +312,7 @@ Namespace Infragistics.Win.UltraWinSchedule
             Return False
         End Function
 
-        Public Function PerformKeyAction(action As UltraDayViewAction) As Boolean
+        Public Function PerformKeyAction(action As UltraDayViewAction, shift As Boolean, control As Boolean) As Boolean
             Return PerformAction(action)
         End Function
 
