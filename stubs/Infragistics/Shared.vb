@@ -5,7 +5,7 @@ Namespace Infragistics.Shared
 
     ''' <summary>Base of the Infragistics sub-objects: a Tag and a change notification.</summary>
     Public MustInherit Class SubObjectBase
-        Public Property Tag As Object
+        Public Overridable Property Tag As Object
         Public Event SubObjectPropChanged As EventHandler
         Protected Overridable Sub NotifyPropChange()
             RaiseEvent SubObjectPropChanged(Me, EventArgs.Empty)

@@ -29,6 +29,8 @@ Namespace Infragistics.Win
         GlassBottom20
         GlassBottom37
         GlassBottom50
+        VerticalContinuous
+        HorizontalContinuous
     End Enum
     Public Enum UIElementBorderStyle
         [Default]
@@ -61,6 +63,7 @@ Namespace Infragistics.Win
         WindowsVista
         Office2007RibbonButton
         Office2010Button
+        Office2010ToolbarButton
     End Enum
     Public Enum ButtonDisplayStyle
         Always

@@ -100,6 +100,16 @@ Namespace Infragistics.Win.UltraWinDock
         Public Property HasVerticalCaptionGrabHandleAppearance As Boolean = True
         Public Property HasHotTrackingSlidingGroupAppearance As Boolean = True
         Public Property HasHotTrackingTabAppearance As Boolean = True
+        Public Property HasSelectedSlidingGroupAppearance As Boolean = True
+        Public Property HasSlidingGroupAppearance As Boolean = True
+        Public Property HasActiveCaptionAppearance As Boolean = True
+        Public Property HasAppearance As Boolean = True
+        Public Property HasPaneAppearance As Boolean = True
+        Public Property HasTabAppearance As Boolean = True
+        Public Property HasActiveTabAppearance As Boolean = True
+        Public Property HasSelectedTabAppearance As Boolean = True
+        Public Property HasHotTrackingCaptionAppearance As Boolean = True
+        Public Property TabAreaAppearance As AppearanceBase = New Appearance()
     End Class
 
     Public Class GroupSettings
@@ -110,6 +120,24 @@ Namespace Infragistics.Win.UltraWinDock
         Public Property SelectedItemAppearance As AppearanceBase = New Appearance()
         Public Property Appearance As AppearanceBase = New Appearance()
         Public Property Enabled As Boolean = True
+        Public Property HasAppearance As Boolean = True
+        Public Property FooterAreaAppearance As AppearanceBase = New Appearance()
+        Public Property HasFooterAreaAppearance As Boolean = True
+        Public Property HeaderAreaAppearance As AppearanceBase = New Appearance()
+        Public Property HasHeaderAreaAppearance As Boolean = True
+        Public Property HotTrackedItemAreaAppearance As AppearanceBase = New Appearance()
+        Public Property HasHotTrackedItemAreaAppearance As Boolean = True
+        Public Property ItemAppearance As AppearanceBase = New Appearance()
+        Public Property HasItemAppearance As Boolean = True
+        Public Property ItemDescriptionAreaAppearance As AppearanceBase = New Appearance()
+        Public Property HasItemDescriptionAreaAppearance As Boolean = True
+        Public Property ItemDescriptionBodyAppearance As AppearanceBase = New Appearance()
+        Public Property HasItemDescriptionBodyAppearance As Boolean = True
+        Public Property ItemDescriptionHeaderAppearance As AppearanceBase = New Appearance()
+        Public Property HasItemDescriptionHeaderAppearance As Boolean = True
+        Public Property ListHeaderAppearance As AppearanceBase = New Appearance()
+        Public Property HasListHeaderAppearance As Boolean = True
+        Public Property HasSelectedItemAppearance As Boolean = True
     End Class
 
     Public Class ControlPaneEventArgs
@@ -628,6 +656,9 @@ Namespace Infragistics.Win.UltraWinDock
         Public Sub UnpinAll()
             For Each p In AllControlPanes() : p.Pinned = False : Next
         End Sub
+        Public Property SplitterBarAppearance As AppearanceBase = New Appearance()
+        Public Event MouseEnterElement As EventHandler(Of UIElementEventArgs)
+        Public Event MouseLeaveElement As EventHandler(Of UIElementEventArgs)
     End Class
 #End Region
 

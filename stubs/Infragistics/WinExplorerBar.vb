@@ -54,6 +54,11 @@ Namespace Infragistics.Win.UltraWinExplorerBar
         Public Property EditAppearance As AppearanceBase = New Appearance()
         Public Property HeaderAppearance As AppearanceBase = New Appearance()
         Public Property ItemAreaAppearance As AppearanceBase = New Appearance()
+        Public Property HasAppearance As Boolean = True
+        Public Property ActiveHeaderAppearance As AppearanceBase = New Appearance()
+        Public Property HeaderHotTrackAppearance As AppearanceBase = New Appearance()
+        Public Property SelectedHeaderAppearance As AppearanceBase = New Appearance()
+        Public Property NavigationPaneHeaderAppearance As AppearanceBase = New Appearance()
     End Class
 
     Public Class ItemSettings
@@ -66,9 +71,11 @@ Namespace Infragistics.Win.UltraWinExplorerBar
         Public Property AppearancesSmall As New AppearancesHolder()
         Public Property AppearancesLarge As New AppearancesHolder()
         Public Property SeparatorStyle As Integer
+        Public Property UseDefaultImage As DefaultableBoolean
+        Public Property Indent As Integer
     End Class
 
-    Public Class GroupSettings
+    Public Class UltraExplorerBarGroupSettings
         Public Property ShowExpansionIndicator As DefaultableBoolean
         Public Property HeaderButtonStyle As UIElementButtonStyle
         Public Property ItemSort As ItemSortType
@@ -77,6 +84,9 @@ Namespace Infragistics.Win.UltraWinExplorerBar
         Public Property Style As Integer
         Public Property AppearancesSmall As New AppearancesHolder()
         Public Property AppearancesLarge As New AppearancesHolder()
+        Public Property HeaderVisible As DefaultableBoolean
+        Public Property AllowItemDrop As DefaultableBoolean
+        Public Property TabAreaAppearance As AppearanceBase = New Appearance()
     End Class
 
     Public Class UltraExplorerBarItem
@@ -122,6 +132,10 @@ Namespace Infragistics.Win.UltraWinExplorerBar
                 m_Node.TreeView.LabelEdit = True
                 m_Node.BeginEdit()
             End If
+        End Sub
+        ' Starts editing the item's text in place.
+        Public Sub Rename()
+            EnterEditMode()
         End Sub
     End Class
 
@@ -175,7 +189,7 @@ Namespace Infragistics.Win.UltraWinExplorerBar
                 If m_Node IsNot Nothing Then m_Node.Text = value
             End Set
         End Property
-        Public Property Settings As New GroupSettings()
+        Public Property Settings As New UltraExplorerBarGroupSettings()
         Public Property Visible As Boolean = True
         Public Property Expanded As Boolean = True
         Public Property Container As Control
@@ -273,7 +287,7 @@ Namespace Infragistics.Win.UltraWinExplorerBar
 
         Public ReadOnly Property Groups As GroupsCollection
         Public Property ItemSettings As New ItemSettings()
-        Public Property GroupSettings As New GroupSettings()
+        Public Property GroupSettings As New UltraExplorerBarGroupSettings()
         Public Property Style As UltraExplorerBarStyle
         Public Property ViewStyle As UltraExplorerBarViewStyle
         Public Property ShowDefaultContextMenu As Boolean = True
@@ -408,6 +422,15 @@ Namespace Infragistics.Win.UltraWinExplorerBar
         Public Sub EndInit() Implements ISupportInitialize.EndInit
             Rebuild()
         End Sub
+        Public Property UseOsThemes As DefaultableBoolean
+        Public Function GetItemByKey(key As String) As UltraExplorerBarItem
+            For Each g In Groups
+                For Each i In g.Items
+                    If String.Equals(i.Key, key, StringComparison.OrdinalIgnoreCase) Then Return i
+                Next
+            Next
+            Return Nothing
+        End Function
     End Class
 
 End Namespace

@@ -324,6 +324,10 @@ Namespace Infragistics.Win.UltraWinSchedule
             If disposing Then m_Tip.Dispose()
             MyBase.Dispose(disposing)
         End Sub
+        Public Property AllDayEventAreaAppearance As AppearanceBase = New Appearance()
+        Public Property EditAppearance As AppearanceBase = New Appearance()
+        Public Property SelectedTimeSlotAppearance As AppearanceBase = New Appearance()
+        Public Property SelectedVisibleDayAppearance As AppearanceBase = New Appearance()
     End Class
 
     ''' <summary>One or more months; a click selects days in the calendar info.</summary>
@@ -448,6 +452,10 @@ Namespace Infragistics.Win.UltraWinSchedule
             End If
             CalendarInfo.ActiveDay = d
         End Sub
+        Public Property MonthPopupAppearance As AppearanceBase = New Appearance()
+        Public Property MonthScrollButtonAppearance As AppearanceBase = New Appearance()
+        Public Property ScrollButtonAppearance As AppearanceBase = New Appearance()
+        Public Property YearScrollButtonAppearance As AppearanceBase = New Appearance()
     End Class
 
     ''' <summary>One month in weeks, with the appointments of each day listed in its cell.</summary>
@@ -470,6 +478,7 @@ Namespace Infragistics.Win.UltraWinSchedule
                 Next
             Next
         End Sub
+
     End Class
 
 End Namespace
@@ -491,5 +500,17 @@ Namespace Infragistics.Win.UltraWinSchedule.MonthViewSingle
             Me.Appointment = appointment
         End Sub
         Public ReadOnly Property Appointment As Appointment
+    End Class
+End Namespace
+
+Namespace Infragistics.Win.UltraWinSchedule
+    ''' <summary>The seven days of the active day's week, in time slots.</summary>
+    Public Class UltraWeekView
+        Inherits UltraDayView
+        Protected Overrides Sub OnCreateControl()
+            Dim first = CalendarInfo.GetDateForFirstDayOfWeek(CalendarInfo.ActiveDay.Date)
+            CalendarInfo.SelectedDateRanges.Add(first, first.AddDays(6), True)
+            MyBase.OnCreateControl()
+        End Sub
     End Class
 End Namespace

@@ -216,6 +216,7 @@ Namespace Infragistics.Win.UltraWinStatusBar
         Public Sub EndUpdate()
             ResumeLayout()
         End Sub
+        Public Property PanelAppearance As AppearanceBase = New Appearance()
     End Class
 
 End Namespace

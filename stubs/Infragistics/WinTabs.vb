@@ -67,6 +67,8 @@ Namespace Infragistics.Win.UltraWinTabControl
         Office2007Ribbon
         VisioTabStrip
         VistaTabStrip
+        Office2010
+        Office2010Backstage
     End Enum
     Public Enum ViewStyle
         [Default]
@@ -189,6 +191,9 @@ Namespace Infragistics.Win.UltraWinTabControl
                 Selected = value
             End Set
         End Property
+        Public Sub Dispose()
+            If m_Control IsNot Nothing Then m_Control.Tabs.Remove(Me)
+        End Sub
     End Class
 
     Public Class UltraTabsCollection
@@ -398,6 +403,12 @@ Namespace Infragistics.Win.UltraWinTabControl
         Public Sub EndInit() Implements ISupportInitialize.EndInit
             TabsChanged()
         End Sub
+        Public ReadOnly Property TabPageMargins As New Infragistics.Win.Misc.GroupBoxContentPadding()
+        Public ReadOnly Property UIElement As UIElement
+            Get
+                Return New UIElement() With {.Rect = ClientRectangle, .Control = Me}
+            End Get
+        End Property
     End Class
 
     Public Enum UltraTabControlAction
@@ -448,6 +459,7 @@ Namespace Infragistics.Win.UltraWinTabbedMdi
         Public Property TabAreaAppearance As AppearanceBase = New Appearance()
         Public Property ShowCloseButton As DefaultableBoolean
         Public Property TabStyle As Integer
+        Public Property HotTrackCloseButtonAppearance As AppearanceBase = New Appearance()
     End Class
 
     ''' <summary>The tab of one MDI child form.</summary>
@@ -641,6 +653,7 @@ Namespace Infragistics.Win.UltraWinTabbedMdi
 
         Public Sub EndInit() Implements ISupportInitialize.EndInit
         End Sub
+        Public Event InitializeContextMenu As EventHandler
     End Class
 
 End Namespace

@@ -73,6 +73,7 @@ Namespace Infragistics.Win.UltraWinToolbars
         Hidden
         Standard
         VisualStudio2005
+        Raised
     End Enum
     Public Enum MenuAnimationStyle
         [Default]
@@ -723,6 +724,9 @@ Namespace Infragistics.Win.UltraWinToolbars
             Dim m = Manager
             If m IsNot Nothing Then m.Invalidate()
         End Sub
+        Public Shadows Function GetEnumerator() As ToolEnumerator
+            Return New ToolEnumerator(Me.ToList())
+        End Function
     End Class
 
     Public Class OptionSet
@@ -1000,6 +1004,7 @@ Namespace Infragistics.Win.UltraWinToolbars
                 Return m_Ribbon
             End Get
         End Property
+        Public Property TabSettings As New ToolbarSettings()
     End Class
 
     Public Class ContextualTabGroupCollection
@@ -1026,6 +1031,7 @@ Namespace Infragistics.Win.UltraWinToolbars
                 Return m_Menu.m_Ribbon.m_Manager
             End Get
         End Property
+        Public Property MaxWidth As Integer
     End Class
 
     Public Class ApplicationMenuToolAreaLeft
@@ -1556,6 +1562,36 @@ Namespace Infragistics.Win.UltraWinToolbars
         Public Sub New(parent As UIElement, menuItemContext As Object)
             MyBase.New(parent)
             PrimaryContext = menuItemContext
+        End Sub
+    End Class
+End Namespace
+
+Namespace Infragistics.Win.UltraWinToolbars
+    Public Class ToolEnumerator
+        Implements IEnumerator(Of ToolBase)
+        Private ReadOnly m_Tools As List(Of ToolBase)
+        Private m_Index As Integer = -1
+        Public Sub New(tools As List(Of ToolBase))
+            m_Tools = tools
+        End Sub
+        Public ReadOnly Property Current As ToolBase Implements IEnumerator(Of ToolBase).Current
+            Get
+                Return m_Tools(m_Index)
+            End Get
+        End Property
+        Private ReadOnly Property Current1 As Object Implements IEnumerator.Current
+            Get
+                Return Current
+            End Get
+        End Property
+        Public Function MoveNext() As Boolean Implements IEnumerator.MoveNext
+            m_Index += 1
+            Return m_Index < m_Tools.Count
+        End Function
+        Public Sub Reset() Implements IEnumerator.Reset
+            m_Index = -1
+        End Sub
+        Public Sub Dispose() Implements IDisposable.Dispose
         End Sub
     End Class
 End Namespace

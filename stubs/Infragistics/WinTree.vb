@@ -67,6 +67,8 @@ Namespace Infragistics.Win.UltraWinTree
         [Default]
         Show
         Hide
+        [On]
+        Off
     End Enum
     Public Enum TabNavigation
         [Default]
@@ -98,6 +100,7 @@ Namespace Infragistics.Win.UltraWinTree
     End Enum
     Public Enum SelectionBehavior
         [Default]
+        None
         ReplaceSelection
         AppendSelection
         FullRow
@@ -330,6 +333,7 @@ Namespace Infragistics.Win.UltraWinTree
         Public Property TipStyleCell As Integer
         Public Sub PerformAutoResize()
         End Sub
+        Public Property SortComparer As IComparer
     End Class
 
     Public Class ColumnLayoutInfo
@@ -422,6 +426,11 @@ Namespace Infragistics.Win.UltraWinTree
         End Function
         Public Sub EndEdit(cancel As Boolean)
         End Sub
+        Public ReadOnly Property Key As String
+            Get
+                Return Column.Key
+            End Get
+        End Property
     End Class
 
     Public Class CellsCollection
@@ -712,6 +721,28 @@ Namespace Infragistics.Win.UltraWinTree
             If IsEditing Then MyBase.EndEdit(True)
         End Sub
         Public Sub EndCellEdit(cancel As Boolean)
+        End Sub
+        ' Lets the node stand where the callers cast it to an Infragistics sub-object (to set its Tag).
+        Public Shared Widening Operator CType(node As UltraTreeNode) As SubObjectBase
+            Return New NodeTagHolder(node)
+        End Operator
+        Private Class NodeTagHolder
+            Inherits SubObjectBase
+            Private ReadOnly m_Node As UltraTreeNode
+            Public Sub New(node As UltraTreeNode)
+                m_Node = node
+            End Sub
+            Public Overrides Property Tag As Object
+                Get
+                    Return m_Node.Tag
+                End Get
+                Set(value As Object)
+                    m_Node.Tag = value
+                End Set
+            End Property
+        End Class
+        Public Sub ResetSelected()
+            Selected = False
         End Sub
     End Class
 
@@ -1251,6 +1282,7 @@ Namespace Infragistics.Win.UltraWinTree
                     If SelectedNode IsNot Nothing Then SelectedNode.EndEdit(False)
             End Select
         End Sub
+        Public Event CellValueChanged As EventHandler(Of CellValueChangedEventArgs)
     End Class
 
     Public Enum UltraTreeAction
@@ -1260,4 +1292,19 @@ Namespace Infragistics.Win.UltraWinTree
     End Enum
 #End Region
 
+End Namespace
+
+Namespace Infragistics.Win.UltraWinTree
+    Public Class CellValueChangedEventArgs
+        Inherits EventArgs
+        Public Sub New(cell As UltraTreeNodeCell)
+            Me.Cell = cell
+        End Sub
+        Public ReadOnly Property Cell As UltraTreeNodeCell
+        Public ReadOnly Property Node As UltraTreeNode
+            Get
+                Return Cell.Node
+            End Get
+        End Property
+    End Class
 End Namespace
