@@ -479,6 +479,10 @@ Namespace Infragistics.Win
             MyBase.ClearItems()
             Changed?.Invoke()
         End Sub
+        ' True when an item holds the value as its data value or shows it as its text.
+        Public Overloads Function Contains(value As Object) As Boolean
+            Return Me.Any(Function(i) Object.Equals(i.DataValue, value) OrElse (TypeOf value Is String AndAlso String.Equals(i.DisplayText, CStr(value))))
+        End Function
     End Class
 
     Public Class ValueList
@@ -641,6 +645,11 @@ Namespace Infragistics.Win
                 PositionChildElements()
             End If
         End Sub
+        Public ReadOnly Property CurrentMousePosition As Point
+            Get
+                Return If(Control Is Nothing, System.Windows.Forms.Control.MousePosition, Control.PointToClient(System.Windows.Forms.Control.MousePosition))
+            End Get
+        End Property
     End Class
 
     Public Class UIElementsCollection

@@ -165,6 +165,9 @@ Namespace Infragistics.Win.UltraWinExplorerBar
         Protected Overrides Sub OnItemRemoved(item As UltraExplorerBarItem)
             m_Group.Changed()
         End Sub
+        Public Overloads Function Add(key As String) As UltraExplorerBarItem
+            Return Add(key, key)
+        End Function
     End Class
 
     Public Class UltraExplorerBarGroup
@@ -237,6 +240,9 @@ Namespace Infragistics.Win.UltraWinExplorerBar
         Protected Overrides Sub OnItemRemoved(item As UltraExplorerBarGroup)
             m_Bar.Rebuild()
         End Sub
+        Public Overloads Function Add(key As String) As UltraExplorerBarGroup
+            Return Add(key, key)
+        End Function
     End Class
 
     Public Class ItemEventArgs

@@ -275,6 +275,10 @@ Namespace Infragistics.Win.UltraWinToolbars
         Public Property HasFloatingAppearance As Boolean = True
         Public Property ShowInCustomizer As DefaultableBoolean
         Public Property FillEntireRow As DefaultableBoolean
+        Public Property SelectedAppearance As AppearanceBase = New Appearance()
+        Public Property TabItemAppearance As AppearanceBase = New Appearance()
+        Public Property HotTrackTabItemAppearance As AppearanceBase = New Appearance()
+        Public Property HotTrackSelectedTabItemAppearance As AppearanceBase = New Appearance()
     End Class
 #End Region
 

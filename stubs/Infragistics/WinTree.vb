@@ -1306,5 +1306,15 @@ Namespace Infragistics.Win.UltraWinTree
                 Return Cell.Node
             End Get
         End Property
+        Public ReadOnly Property Column As UltraTreeNodeColumn
+            Get
+                Return Cell.Column
+            End Get
+        End Property
+        Public ReadOnly Property CurrentValue As Object
+            Get
+                Return Cell.Value
+            End Get
+        End Property
     End Class
 End Namespace
