@@ -1554,6 +1554,7 @@ Namespace Infragistics.Win.UltraWinToolbars
         End Sub
         Public Sub Customize()
         End Sub
+        Public Event BeforeToolbarListDropdown As BeforeToolbarListDropdownEventHandler
     End Class
 #End Region
 
@@ -1598,4 +1599,14 @@ Namespace Infragistics.Win.UltraWinToolbars
         Public Sub Dispose() Implements IDisposable.Dispose
         End Sub
     End Class
+End Namespace
+
+Namespace Infragistics.Win.UltraWinToolbars
+    Public Class BeforeToolbarListDropdownEventArgs
+        Inherits System.ComponentModel.CancelEventArgs
+        Public Property ShowQuickAccessToolbarAddRemoveMenuItem As Boolean = True
+        Public Property ShowQuickAccessToolbarPositionMenuItem As Boolean = True
+        Public Property ShowCustomizeMenuItem As Boolean = True
+    End Class
+    Public Delegate Sub BeforeToolbarListDropdownEventHandler(sender As Object, e As BeforeToolbarListDropdownEventArgs)
 End Namespace
