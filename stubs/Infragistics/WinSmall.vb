@@ -75,6 +75,10 @@ Namespace Infragistics.Win.UltraWinToolTip
             If disposing Then m_Tip.Dispose()
             MyBase.Dispose(disposing)
         End Sub
+        Public Sub ShowToolTip(control As Control, screenLocation As Point)
+            Dim info = GetUltraToolTip(control)
+            m_Tip.Show(info.ToolTipText, control, control.PointToClient(screenLocation))
+        End Sub
     End Class
 End Namespace
 

@@ -1555,6 +1555,7 @@ Namespace Infragistics.Win.UltraWinToolbars
         Public Sub Customize()
         End Sub
         Public Event BeforeToolbarListDropdown As BeforeToolbarListDropdownEventHandler
+        Public Event BeforeDisplayCustomizeDialog As BeforeDisplayCustomizeDialogEventHandler
     End Class
 #End Region
 
@@ -1609,4 +1610,15 @@ Namespace Infragistics.Win.UltraWinToolbars
         Public Property ShowCustomizeMenuItem As Boolean = True
     End Class
     Public Delegate Sub BeforeToolbarListDropdownEventHandler(sender As Object, e As BeforeToolbarListDropdownEventArgs)
+End Namespace
+
+Namespace Infragistics.Win.UltraWinToolbars
+    Public Class BeforeDisplayCustomizeDialogEventArgs
+        Inherits System.ComponentModel.CancelEventArgs
+        Public Sub New(customizerForm As Form)
+            Me.CustomizerForm = customizerForm
+        End Sub
+        Public ReadOnly Property CustomizerForm As Form
+    End Class
+    Public Delegate Sub BeforeDisplayCustomizeDialogEventHandler(sender As Object, e As BeforeDisplayCustomizeDialogEventArgs)
 End Namespace

@@ -333,6 +333,8 @@ Namespace Infragistics.Win.UltraWinTree
         Public Property TipStyleCell As Integer
         Public Sub PerformAutoResize()
         End Sub
+        Public Sub PerformAutoResize(mode As ColumnAutoSizeMode)
+        End Sub
         Public Property SortComparer As IComparer
     End Class
 
@@ -883,6 +885,12 @@ Namespace Infragistics.Win.UltraWinTree
         End Property
         Public Sub SortByPosition()
         End Sub
+        Public Overloads Sub AddRange(nodes As IEnumerable(Of UltraTreeNode), clearExisting As Boolean)
+            If clearExisting Then Clear()
+            For Each n In nodes
+                If Not Contains(n) Then Add(n)
+            Next
+        End Sub
         Public Shadows Function GetEnumerator() As NodeEnumerator
             Return New NodeEnumerator(Me.ToList())
         End Function
@@ -1254,8 +1262,8 @@ Namespace Infragistics.Win.UltraWinTree
             RaiseEvent AfterCellExitEditMode(Me, e)
         End Sub
 
-        Protected Overridable Sub OnSelectionDragStart(e As EventArgs)
-            RaiseEvent SelectionDragStart(Me, e)
+        Protected Overridable Sub OnSelectionDragStart()
+            RaiseEvent SelectionDragStart(Me, EventArgs.Empty)
         End Sub
 
         Protected Overridable Sub OnBeginInit()
@@ -1271,7 +1279,7 @@ Namespace Infragistics.Win.UltraWinTree
 
         Protected Overrides Sub OnItemDrag(e As ItemDragEventArgs)
             MyBase.OnItemDrag(e)
-            OnSelectionDragStart(EventArgs.Empty)
+            OnSelectionDragStart()
         End Sub
 
         Public Sub PerformAction(action As UltraTreeAction, shift As Boolean, ctrl As Boolean)
