@@ -979,6 +979,7 @@ Namespace Infragistics.Win.UltraWinTree
         Private ReadOnly m_Images As New ImageList() With {.ColorDepth = ColorDepth.Depth32Bit}
         Private ReadOnly m_ImageKeys As New Dictionary(Of Image, String)
         Private m_Selecting As Boolean
+        Private m_Activating As Boolean
         Friend Const BlankKey As String = "__blank"
 
         Public Sub New()
@@ -1063,11 +1064,11 @@ Namespace Infragistics.Win.UltraWinTree
                 Return TryCast(SelectedNode, UltraTreeNode)
             End Get
             Set(value As UltraTreeNode)
-                m_Selecting = True
+                m_Activating = True
                 Try
                     SelectedNode = value
                 Finally
-                    m_Selecting = False
+                    m_Activating = False
                 End Try
             End Set
         End Property
@@ -1187,7 +1188,7 @@ Namespace Infragistics.Win.UltraWinTree
         Protected Overrides Sub OnBeforeSelect(e As TreeViewCancelEventArgs)
             MyBase.OnBeforeSelect(e)
             Dim node = TryCast(e.Node, UltraTreeNode)
-            If m_Selecting OrElse node Is Nothing Then Return
+            If m_Selecting OrElse m_Activating OrElse node Is Nothing Then Return
             Dim args As New BeforeSelectEventArgs(New SelectedNodesCollection({node}))
             RaiseEvent BeforeSelect(Me, args)
             e.Cancel = args.Cancel
@@ -1197,12 +1198,13 @@ Namespace Infragistics.Win.UltraWinTree
             MyBase.OnAfterSelect(e)
             Dim node = TryCast(e.Node, UltraTreeNode)
             If node Is Nothing Then Return
-            If Not m_Selecting Then
+            ' Setting ActiveNode only activates the node; a click or Selected selects it too.
+            If Not m_Selecting AndAlso Not m_Activating Then
                 SelectedNodes.Clear()
                 SelectedNodes.Add(node)
             End If
             RaiseEvent AfterActivate(Me, New NodeEventArgs(node))
-            RaiseEvent AfterSelect(Me, New SelectEventArgs(SelectedNodes))
+            If Not m_Activating Then RaiseEvent AfterSelect(Me, New SelectEventArgs(SelectedNodes))
         End Sub
 
         Protected Overrides Sub OnBeforeExpand(e As TreeViewCancelEventArgs)
