@@ -643,7 +643,7 @@ Namespace Infragistics.Win.UltraWinDock
             For Each p In m_Panels
                 p.SendToBack()
             Next
-            For Each c In m_Host.Controls.OfType(Of Control)().Where(Function(x) TypeOf x Is ToolStrip OrElse TypeOf x Is UltraWinToolbars.UltraToolbarsDockArea OrElse TypeOf x Is StatusStrip).ToList()
+            For Each c In m_Host.Controls.OfType(Of Control)().Where(Function(x) TypeOf x Is UltraWinToolbars.UltraToolbarsDockArea OrElse TypeOf x Is StatusStrip OrElse TypeOf x Is MenuStrip).ToList()
                 c.SendToBack()
             Next
             m_Host.ResumeLayout()

@@ -595,6 +595,7 @@ Namespace Infragistics.Win.UltraWinTabbedMdi
                 If value Is Nothing Then Return
                 AddHandler value.MdiChildActivate, AddressOf ChildActivated
                 value.Controls.Add(m_Strip)
+                m_Strip.BringToFront()
             End Set
         End Property
 
@@ -632,7 +633,11 @@ Namespace Infragistics.Win.UltraWinTabbedMdi
                                             RaiseEvent TabClosed(Me, New MdiTabEventArgs(tab))
                                         End Sub
             m_Strip.Items.Add(b)
-            form.WindowState = FormWindowState.Maximized
+            If m_Parent IsNot Nothing AndAlso m_Parent.IsHandleCreated Then
+                m_Parent.BeginInvoke(New MethodInvoker(Sub() If Not form.IsDisposed Then form.WindowState = FormWindowState.Maximized))
+            Else
+                form.WindowState = FormWindowState.Maximized
+            End If
             RaiseEvent TabDisplayed(Me, New MdiTabEventArgs(tab))
             Return tab
         End Function
