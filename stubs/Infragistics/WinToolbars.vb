@@ -1399,6 +1399,7 @@ Namespace Infragistics.Win.UltraWinToolbars
             End If
             Dim item = CreateItem(tool, root, onToolbar)
             items.Add(item)
+            root.SharedProps.Items.RemoveAll(Function(i) i.Owner Is Nothing)
             root.SharedProps.Items.Add(item)
         End Sub
 
