@@ -67,6 +67,8 @@ Namespace Infragistics.Win.UltraWinTabControl
         Office2007Ribbon
         VisioTabStrip
         VistaTabStrip
+        Office2010
+        Office2010Backstage
     End Enum
     Public Enum ViewStyle
         [Default]
@@ -189,6 +191,9 @@ Namespace Infragistics.Win.UltraWinTabControl
                 Selected = value
             End Set
         End Property
+        Public Sub Dispose()
+            If m_Control IsNot Nothing Then m_Control.Tabs.Remove(Me)
+        End Sub
     End Class
 
     Public Class UltraTabsCollection
@@ -398,6 +403,12 @@ Namespace Infragistics.Win.UltraWinTabControl
         Public Sub EndInit() Implements ISupportInitialize.EndInit
             TabsChanged()
         End Sub
+        Public ReadOnly Property TabPageMargins As New Infragistics.Win.Misc.GroupBoxContentPadding()
+        Public ReadOnly Property UIElement As UIElement
+            Get
+                Return New UIElement() With {.Rect = ClientRectangle, .Control = Me}
+            End Get
+        End Property
     End Class
 
     Public Enum UltraTabControlAction
@@ -448,6 +459,7 @@ Namespace Infragistics.Win.UltraWinTabbedMdi
         Public Property TabAreaAppearance As AppearanceBase = New Appearance()
         Public Property ShowCloseButton As DefaultableBoolean
         Public Property TabStyle As Integer
+        Public Property HotTrackCloseButtonAppearance As AppearanceBase = New Appearance()
     End Class
 
     ''' <summary>The tab of one MDI child form.</summary>
@@ -583,6 +595,7 @@ Namespace Infragistics.Win.UltraWinTabbedMdi
                 If value Is Nothing Then Return
                 AddHandler value.MdiChildActivate, AddressOf ChildActivated
                 value.Controls.Add(m_Strip)
+                m_Strip.BringToFront()
             End Set
         End Property
 
@@ -620,7 +633,11 @@ Namespace Infragistics.Win.UltraWinTabbedMdi
                                             RaiseEvent TabClosed(Me, New MdiTabEventArgs(tab))
                                         End Sub
             m_Strip.Items.Add(b)
-            form.WindowState = FormWindowState.Maximized
+            If m_Parent IsNot Nothing AndAlso m_Parent.IsHandleCreated Then
+                m_Parent.BeginInvoke(New MethodInvoker(Sub() If Not form.IsDisposed Then form.WindowState = FormWindowState.Maximized))
+            Else
+                form.WindowState = FormWindowState.Maximized
+            End If
             RaiseEvent TabDisplayed(Me, New MdiTabEventArgs(tab))
             Return tab
         End Function
@@ -641,6 +658,7 @@ Namespace Infragistics.Win.UltraWinTabbedMdi
 
         Public Sub EndInit() Implements ISupportInitialize.EndInit
         End Sub
+        Public Event InitializeContextMenu As EventHandler
     End Class
 
 End Namespace

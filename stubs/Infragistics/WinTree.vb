@@ -13,6 +13,7 @@ Namespace Infragistics.Win.UltraWinTree
         Windows7
         Office2007
         Office2010
+        WindowsAtLeastXP
     End Enum
     Public Enum SelectType
         [Default]
@@ -55,10 +56,19 @@ Namespace Infragistics.Win.UltraWinTree
         ResizeAllColumns
         ExtendLastColumn
     End Enum
+    Public Enum ColumnAutoSizeMode
+        None
+        VisibleNodes
+        AllNodes
+        AllNodesWithDescendants
+        Header
+    End Enum
     Public Enum TipStyleNode
         [Default]
         Show
         Hide
+        [On]
+        Off
     End Enum
     Public Enum TabNavigation
         [Default]
@@ -90,6 +100,7 @@ Namespace Infragistics.Win.UltraWinTree
     End Enum
     Public Enum SelectionBehavior
         [Default]
+        None
         ReplaceSelection
         AppendSelection
         FullRow
@@ -322,6 +333,9 @@ Namespace Infragistics.Win.UltraWinTree
         Public Property TipStyleCell As Integer
         Public Sub PerformAutoResize()
         End Sub
+        Public Sub PerformAutoResize(mode As ColumnAutoSizeMode)
+        End Sub
+        Public Property SortComparer As IComparer
     End Class
 
     Public Class ColumnLayoutInfo
@@ -357,7 +371,7 @@ Namespace Infragistics.Win.UltraWinTree
         Public Property AllowCellEdit As Integer
         Public Property LabelPosition As Integer
         Public Property NodeTextColumn As UltraTreeNodeColumn
-        Public Property ColumnAutoSizeMode As Integer
+        Public Property ColumnAutoSizeMode As ColumnAutoSizeMode
         Public Property CellWrapText As DefaultableBoolean
         Public Property AllowColMoving As Integer
         Public Property AllowSorting As DefaultableBoolean
@@ -412,6 +426,13 @@ Namespace Infragistics.Win.UltraWinTree
         Public Function BeginEdit() As Boolean
             Return EnterEditMode()
         End Function
+        Public Sub EndEdit(cancel As Boolean)
+        End Sub
+        Public ReadOnly Property Key As String
+            Get
+                Return Column.Key
+            End Get
+        End Property
     End Class
 
     Public Class CellsCollection
@@ -703,6 +724,28 @@ Namespace Infragistics.Win.UltraWinTree
         End Sub
         Public Sub EndCellEdit(cancel As Boolean)
         End Sub
+        ' Lets the node stand where the callers cast it to an Infragistics sub-object (to set its Tag).
+        Public Shared Widening Operator CType(node As UltraTreeNode) As SubObjectBase
+            Return New NodeTagHolder(node)
+        End Operator
+        Private Class NodeTagHolder
+            Inherits SubObjectBase
+            Private ReadOnly m_Node As UltraTreeNode
+            Public Sub New(node As UltraTreeNode)
+                m_Node = node
+            End Sub
+            Public Overrides Property Tag As Object
+                Get
+                    Return m_Node.Tag
+                End Get
+                Set(value As Object)
+                    m_Node.Tag = value
+                End Set
+            End Property
+        End Class
+        Public Sub ResetSelected()
+            Selected = False
+        End Sub
     End Class
 
     ''' <summary>The child nodes of a tree or a node.</summary>
@@ -842,6 +885,12 @@ Namespace Infragistics.Win.UltraWinTree
         End Property
         Public Sub SortByPosition()
         End Sub
+        Public Overloads Sub AddRange(nodes As IEnumerable(Of UltraTreeNode), clearExisting As Boolean)
+            If clearExisting Then Clear()
+            For Each n In nodes
+                If Not Contains(n) Then Add(n)
+            Next
+        End Sub
         Public Shadows Function GetEnumerator() As NodeEnumerator
             Return New NodeEnumerator(Me.ToList())
         End Function
@@ -930,6 +979,7 @@ Namespace Infragistics.Win.UltraWinTree
         Private ReadOnly m_Images As New ImageList() With {.ColorDepth = ColorDepth.Depth32Bit}
         Private ReadOnly m_ImageKeys As New Dictionary(Of Image, String)
         Private m_Selecting As Boolean
+        Private m_Activating As Boolean
         Friend Const BlankKey As String = "__blank"
 
         Public Sub New()
@@ -1014,11 +1064,11 @@ Namespace Infragistics.Win.UltraWinTree
                 Return TryCast(SelectedNode, UltraTreeNode)
             End Get
             Set(value As UltraTreeNode)
-                m_Selecting = True
+                m_Activating = True
                 Try
                     SelectedNode = value
                 Finally
-                    m_Selecting = False
+                    m_Activating = False
                 End Try
             End Set
         End Property
@@ -1138,7 +1188,7 @@ Namespace Infragistics.Win.UltraWinTree
         Protected Overrides Sub OnBeforeSelect(e As TreeViewCancelEventArgs)
             MyBase.OnBeforeSelect(e)
             Dim node = TryCast(e.Node, UltraTreeNode)
-            If m_Selecting OrElse node Is Nothing Then Return
+            If m_Selecting OrElse m_Activating OrElse node Is Nothing Then Return
             Dim args As New BeforeSelectEventArgs(New SelectedNodesCollection({node}))
             RaiseEvent BeforeSelect(Me, args)
             e.Cancel = args.Cancel
@@ -1148,12 +1198,13 @@ Namespace Infragistics.Win.UltraWinTree
             MyBase.OnAfterSelect(e)
             Dim node = TryCast(e.Node, UltraTreeNode)
             If node Is Nothing Then Return
-            If Not m_Selecting Then
+            ' Setting ActiveNode only activates the node; a click or Selected selects it too.
+            If Not m_Selecting AndAlso Not m_Activating Then
                 SelectedNodes.Clear()
                 SelectedNodes.Add(node)
             End If
             RaiseEvent AfterActivate(Me, New NodeEventArgs(node))
-            RaiseEvent AfterSelect(Me, New SelectEventArgs(SelectedNodes))
+            If Not m_Activating Then RaiseEvent AfterSelect(Me, New SelectEventArgs(SelectedNodes))
         End Sub
 
         Protected Overrides Sub OnBeforeExpand(e As TreeViewCancelEventArgs)
@@ -1213,8 +1264,8 @@ Namespace Infragistics.Win.UltraWinTree
             RaiseEvent AfterCellExitEditMode(Me, e)
         End Sub
 
-        Protected Overridable Sub OnSelectionDragStart(e As EventArgs)
-            RaiseEvent SelectionDragStart(Me, e)
+        Protected Overridable Sub OnSelectionDragStart()
+            RaiseEvent SelectionDragStart(Me, EventArgs.Empty)
         End Sub
 
         Protected Overridable Sub OnBeginInit()
@@ -1230,7 +1281,7 @@ Namespace Infragistics.Win.UltraWinTree
 
         Protected Overrides Sub OnItemDrag(e As ItemDragEventArgs)
             MyBase.OnItemDrag(e)
-            OnSelectionDragStart(EventArgs.Empty)
+            OnSelectionDragStart()
         End Sub
 
         Public Sub PerformAction(action As UltraTreeAction, shift As Boolean, ctrl As Boolean)
@@ -1241,6 +1292,7 @@ Namespace Infragistics.Win.UltraWinTree
                     If SelectedNode IsNot Nothing Then SelectedNode.EndEdit(False)
             End Select
         End Sub
+        Public Event CellValueChanged As EventHandler(Of CellValueChangedEventArgs)
     End Class
 
     Public Enum UltraTreeAction
@@ -1250,4 +1302,29 @@ Namespace Infragistics.Win.UltraWinTree
     End Enum
 #End Region
 
+End Namespace
+
+Namespace Infragistics.Win.UltraWinTree
+    Public Class CellValueChangedEventArgs
+        Inherits EventArgs
+        Public Sub New(cell As UltraTreeNodeCell)
+            Me.Cell = cell
+        End Sub
+        Public ReadOnly Property Cell As UltraTreeNodeCell
+        Public ReadOnly Property Node As UltraTreeNode
+            Get
+                Return Cell.Node
+            End Get
+        End Property
+        Public ReadOnly Property Column As UltraTreeNodeColumn
+            Get
+                Return Cell.Column
+            End Get
+        End Property
+        Public ReadOnly Property CurrentValue As Object
+            Get
+                Return Cell.Value
+            End Get
+        End Property
+    End Class
 End Namespace
