@@ -16,13 +16,22 @@ Namespace ActiproSoftware.Windows.Controls.SyntaxEditor
             m_Editor = editor
         End Sub
 
-        ''' <summary>Reading gives the selected text; setting replaces the selection with the value.</summary>
+        ''' <summary>
+        ''' Reading gives the selected text. Setting selects that text where it first stands in the
+        ''' document (the whole script when given the document text), or puts it in place of the
+        ''' selection when the document does not hold it.
+        ''' </summary>
         Public Property SelectedText As String
             Get
                 Return m_Editor.SelectedText
             End Get
             Set(value As String)
-                m_Editor.SelectedText = value
+                Dim index As Integer = If(String.IsNullOrEmpty(value), -1, m_Editor.Text.IndexOf(value, StringComparison.Ordinal))
+                If index >= 0 Then
+                    m_Editor.Select(index, value.Length)
+                Else
+                    m_Editor.SelectedText = value
+                End If
             End Set
         End Property
     End Class
