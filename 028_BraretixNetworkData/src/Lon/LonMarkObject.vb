@@ -55,6 +55,11 @@ Public MustInherit Class LonMarkObject
 
     Public MustOverride Sub SendRequest(ByVal request As Drf.ObjectRequest)
 
+    Public MustOverride ReadOnly Property DatabaseFiles As GenericNetworkObjectCollection(Of DatabaseFile) Implements IDatabaseFileContainer.DatabaseFiles
+
+    Public Overridable Sub InitializeFromDeviceTemplate(ByVal lmoNode As System.Xml.XmlNode) Implements IXmlTemplateLoadable.InitializeFromDeviceTemplate
+    End Sub
+
     ''' <summary>
     ''' Status is fetched once and cached; later reads return the same object until RefreshStatus is
     ''' called.

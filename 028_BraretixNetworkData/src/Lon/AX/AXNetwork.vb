@@ -19,7 +19,7 @@ Namespace Lon.AX
 
 
 #Region "Properties"
-        Public Overrides Property Name As String Implements IAXEntity.Name
+        Public Overrides Property Name As String
             Get
                 Return m_Name
             End Get

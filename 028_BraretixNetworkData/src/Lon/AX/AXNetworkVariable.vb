@@ -20,7 +20,7 @@ Namespace Lon.AX
 
 
 #Region "Properties"
-        Public Overrides Property Name As String Implements IAXEntity.Name
+        Public Overrides Property Name As String
             Get
                 Return m_Name
             End Get
@@ -30,13 +30,13 @@ Namespace Lon.AX
             End Set
         End Property
 
-        Public Overrides ReadOnly Property Index As Integer Implements IAXEntity.Index
+        Public Overrides ReadOnly Property Index As Integer
             Get
                 Return m_Index
             End Get
         End Property
 
-        Public Overrides ReadOnly Property ProgrammaticName As String Implements IAXEntity.ProgrammaticName
+        Public Overrides ReadOnly Property ProgrammaticName As String
             Get
                 Return m_ProgrammaticName
             End Get

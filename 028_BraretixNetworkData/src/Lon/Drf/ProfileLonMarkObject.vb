@@ -62,7 +62,7 @@ Namespace Lon.Drf
             Throw New NotSupportedException()
         End Function
 
-        Public Overrides Sub SendRequest(ByVal request As Lon.ObjectRequest)
+        Public Overrides Sub SendRequest(ByVal request As ObjectRequest)
             Throw New NotImplementedException()
         End Sub
 

@@ -581,6 +581,13 @@ Namespace Lon.Drf
         End Property
 
         ''' <summary>
+        ''' The units come from the type's format, as the ignored Units setter says, so the
+        ''' measurement system leaves them unchanged.
+        ''' </summary>
+        Private Sub ChangeMeasurementSystem(ByVal newSystem As MeasurementSystem) Implements IPropertyWithUnits.ChangeMeasurementSystem
+        End Sub
+
+        ''' <summary>
         ''' The getter returns the effective minimum, while the setter writes only the custom limit.
         ''' So setting -10 against a type minimum of 0 reads back as 0.
         ''' </summary>
