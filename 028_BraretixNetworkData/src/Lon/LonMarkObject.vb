@@ -57,9 +57,6 @@ Public MustInherit Class LonMarkObject
 
     Public MustOverride ReadOnly Property DatabaseFiles As GenericNetworkObjectCollection(Of DatabaseFile) Implements IDatabaseFileContainer.DatabaseFiles
 
-    Public Overridable Sub InitializeFromDeviceTemplate(ByVal lmoNode As System.Xml.XmlNode) Implements IXmlTemplateLoadable.InitializeFromDeviceTemplate
-    End Sub
-
     ''' <summary>
     ''' Status is fetched once and cached; later reads return the same object until RefreshStatus is
     ''' called.
@@ -95,7 +92,7 @@ Public MustInherit Class LonMarkObject
     End Sub
 
 #Region "Virtual Methods (XML Loadable)"
-    Public Overridable Sub InitializeFromDeviceTemplate(ByVal lmoNode As Xml.XmlNode)
+    Public Overridable Sub InitializeFromDeviceTemplate(ByVal lmoNode As Xml.XmlNode) Implements IXmlTemplateLoadable.InitializeFromDeviceTemplate
         ' Nothing to do here
     End Sub
 #End Region
