@@ -466,14 +466,14 @@ Public MustInherit Class BcpCommunicationManager
         Using SHA256 As New HMACSHA256
             ' Changing 4096, 1000 or 32 changes the digest, so these values have to agree with the
             ' server's computation.
-            pbkdf2 = New Braretix.Shared.Encryption.Pbkdf2(SHA256, Encoding.UTF8.GetBytes(password), Convert.FromBase64String(salt), 4096)
+            pbkdf2 = New Braretix.Shared.Encryption.Pbkdf2(SHA256, System.Text.Encoding.UTF8.GetBytes(password), Convert.FromBase64String(salt), 4096)
             Dim passwordDigest() As Byte = pbkdf2.GetBytes(32)
 
             ' PasswordChallenge = PasswordDigest + Challenge
             ' PasswordChallenge = HMAC_SHA256(PasswordChallenge, Salt, 1000)
 
             Dim passwordChallenge As String = Convert.ToBase64String(passwordDigest) + challenge
-            pbkdf2 = New Braretix.Shared.Encryption.Pbkdf2(SHA256, Encoding.UTF8.GetBytes(passwordChallenge), Convert.FromBase64String(salt), 1000)
+            pbkdf2 = New Braretix.Shared.Encryption.Pbkdf2(SHA256, System.Text.Encoding.UTF8.GetBytes(passwordChallenge), Convert.FromBase64String(salt), 1000)
             passwordDigestBase64 = Convert.ToBase64String(pbkdf2.GetBytes(32))
         End Using
 
