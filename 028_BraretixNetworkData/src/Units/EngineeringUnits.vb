@@ -59,6 +59,47 @@ Namespace Units
         DeltaDegreesKelvin = 121
         Milliseconds = 159
         KilogramsPerCubicMeter = 186
+
+        ' Names other parts use for the same units (a temperature difference in °C equals one in K).
+        Millisecond = 159
+        MillisecondUnit = 159
+        TimeSecond = 73
+        TimeSeconds = 73
+        SecondUnit = 73
+        UNITS_SECONDS = 73
+        ESECONDS = 73
+        enUnitSecs = 73
+        Minute = 72
+        TimeMinute = 72
+        MinuteUnit = 72
+        dtc_minutes = 72
+        min = 72
+        Hour = 71
+        TimeHour = 71
+        Day = 70
+        None = 95
+        NO_UNITS = 95
+        UnitsNoUnits = 95
+        MBUS_NO_UNITS = 95
+        Percentage = 98
+        PercentageUnits = 98
+        UNITS_PERCENT = 98
+        lev_percent = 98
+        ELUX_PERCENTAGE = 98
+        NV_UNITS_PERCENT_S = 98
+        PercentageRelativeHumidity = 29
+        RelativeHumidityInPercent = 29
+        DegreesC = 62
+        CelsiusUnit = 62
+        GPL_SI_Temperature_Celsius = 62
+        DegreesF = 64
+        FahrenheitUnit = 64
+        GPL_Imperial_Temperature_Fahrenheit = 64
+        DeltaDegreesCelsius = 121
+        MilliAmp = 2
+        PascalUnit = 53
+        LuxUnit = 37
+        CO2Ppm = 96
     End Enum
 
 End Namespace
