@@ -138,18 +138,24 @@ Namespace Asn
 
         ''' <summary>
         ''' Gets how an object is encoded at the root: as a primitive, a choice, a single member
-        ''' wrapper or a sequence.
+        ''' wrapper or a sequence. Only a wrapper of an untagged list stands for its list at the
+        ''' root (WeekSchedule: the seven days one after another); a wrapper of a primitive or of
+        ''' a tagged member is read and written as a sequence of that one member.
         ''' </summary>
         Public Shared Function GetObjectAsnDataType(ByVal value As Object) As AsnMemberDataType
             If value Is Nothing OrElse GetAsnPrimitiveType(value.GetType()) <> AsnPrimitiveType.NotDefined Then
                 Return AsnMemberDataType.Primitive
             ElseIf value.GetType().IsDefined(GetType(AsnChoiceAttribute), True) Then
                 Return AsnMemberDataType.Choice
-            ElseIf value.GetType().IsDefined(GetType(AsnSingleMemberWrapperAttribute), True) Then
+            ElseIf value.GetType().IsDefined(GetType(AsnSingleMemberWrapperAttribute), True) AndAlso IsUntaggedList(GetTypeInfo(value.GetType()).Members(0)) Then
                 Return AsnMemberDataType.SingleMemberWrapper
             Else
                 Return AsnMemberDataType.Sequence
             End If
+        End Function
+
+        Private Shared Function IsUntaggedList(ByVal member As AsnMemberInfo) As Boolean
+            Return (member.IsArray OrElse member.IsSequenceOf) AndAlso Not member.IsContextSpecificTagNumber
         End Function
 
         ''' <summary>
