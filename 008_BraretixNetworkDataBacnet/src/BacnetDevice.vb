@@ -108,7 +108,7 @@ Partial Public Class BacnetDevice
 		End Get
 	End Property
 
-	Public ReadOnly Property ModelId As String
+	Public ReadOnly Property ModelId As String Implements IDeviceInformationService.ModelId
 		Get
 			Return m_ModelType
 		End Get
@@ -227,7 +227,7 @@ Partial Public Class BacnetDevice
 		End Get
 	End Property
 
-	Public ReadOnly Property State As DeviceStatus Implements IBacnetService.State, IDeviceInformationService.State
+	Public ReadOnly Property State As DeviceStatus Implements IBacnetService.State
 		Get
 
 			'If the state flag wasn't read yet.

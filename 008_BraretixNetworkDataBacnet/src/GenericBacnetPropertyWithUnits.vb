@@ -137,7 +137,7 @@ Public Class GenericBacnetPropertyWithUnits(Of T)
     ''' <summary>
     ''' Reset the current unit to the base unit.
     ''' </summary>
-    Public Sub ResetUnits()
+    Public Sub ResetUnits() Implements IPropertyWithUnits.ResetUnits
         '' Get the previous value
         Dim oldValue As T = CType(Me.GetValue(), T)
 
@@ -184,7 +184,7 @@ Public Class GenericBacnetPropertyWithUnits(Of T)
     ''' <summary>
     '''Change the property to either SI or US (depending on the Measurement system). 
     ''' </summary>
-    Public Overridable Sub ChangeMeasurementSystem(ByVal newSystem As MeasurementSystem)
+    Public Overridable Sub ChangeMeasurementSystem(ByVal newSystem As MeasurementSystem) Implements IPropertyWithUnits.ChangeMeasurementSystem
         ' Nothing happens when units are frozen or missing, when the group has no base unit
         ' for the target system, or when the units are already in that system.
         If (Not Me.FreezeUnits) AndAlso (Me.Units IsNot Nothing) Then

@@ -346,7 +346,7 @@ Public Class IntegerValue
     ''' <summary>
     ''' Gets or sets the units used by this object.
     ''' </summary>
-    Public Property Units As Unit
+    Public Property Units As Unit Implements IUnitsHolder.Units
         Get
             ' The stored EngineeringUnits code is converted to a Unit on every read; no Unit
             ' instance is kept by this object.

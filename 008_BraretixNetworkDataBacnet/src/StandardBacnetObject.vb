@@ -61,9 +61,19 @@ Public MustInherit Class StandardBacnetObject
 
 #Region "Properties"
 
-    Public ReadOnly Property Owner As IDevice
+    Public ReadOnly Property Owner As INetworkObject Implements INetworkObject.Owner
         Get
             Return m_Owner
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' The owner device's path and the object identifier, which is unique in the device.
+    ''' </summary>
+    Public ReadOnly Property Path As String Implements INetworkObject.Path
+        Get
+            If m_Owner Is Nothing Then Return m_ObjectIdentifier.ToString()
+            Return m_Owner.Path & DataObjectServer.ObjectPathSeparator & m_ObjectIdentifier.ToString()
         End Get
     End Property
 
@@ -82,7 +92,7 @@ Public MustInherit Class StandardBacnetObject
     ''' <summary>
     ''' The Object_Name of the object.
     ''' </summary>
-    Public Shadows Property Name As String
+    Public Shadows Property Name As String Implements INetworkObject.Name
         Get
             Return ObjectName.Value
         End Get
@@ -201,15 +211,14 @@ Public MustInherit Class StandardBacnetObject
     End Function
 
     ''' <summary>
-    ''' The path of the object below its device: the device's relative path and the object's
-    ''' identifier.
+    ''' The path from the given object to this one, built as the other network objects build it.
     ''' </summary>
     Public Function GetRelativePath(ByVal relativeToObject As INetworkObject) As String Implements INetworkObject.GetRelativePath
-        If relativeToObject Is Me OrElse m_Owner Is Nothing Then
+        If relativeToObject Is Me Then
             Return m_ObjectIdentifier.ToString()
         End If
 
-        Return m_Owner.GetRelativePath(relativeToObject) & DataObjectServer.ObjectPathSeparator & m_ObjectIdentifier.ToString()
+        Return Braretix.Shared.Tools.FileSystem.GetRelativePath(Path, relativeToObject.Path).TrimStart("."c, "\"c, "/"c)
     End Function
 
 #End Region
