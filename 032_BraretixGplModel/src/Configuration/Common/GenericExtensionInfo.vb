@@ -6,6 +6,7 @@ Imports Braretix.Shared.Xml
 
 Namespace Configuration.Common
 #Region "Classes Definition"
+#If False Then ' Older copies of the enums; GenericExtensionRegister*.vb hold the ones in use.
 
   Public Enum GenericExtensionRegisterDataType
     None
@@ -42,6 +43,7 @@ Namespace Configuration.Common
     AInputOuput
   End Enum
 
+#End If
 #End Region
 
   ''' <summary>

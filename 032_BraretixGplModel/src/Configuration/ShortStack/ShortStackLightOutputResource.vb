@@ -20,7 +20,7 @@ Namespace Configuration.ShortStack
     ''' </summary>
     <Serializable()> <Description("Light Output")> <IncludeInStatistics(True)> <DefaultResourceMode(ResourceMode.MultipleResources Or ResourceMode.MultipleIndexes Or  _
                                                 ResourceMode.SharingAllowed Or ResourceMode.InactiveAllowed Or _
-                                                ResourceMode.Dynamic)> <Global.Braretix.Gpl.Model.Configuration.Common.ResourceConfigurationInfo("LightOutput")> <Global.Braretix.Gpl.Model.ResourceBlockInfo(GetType(Shapes.Blocks.ShortStack.ShortStackLightOutput))> <PointTypeId(21)> Public Class ShortStackLightOutputResource
+                                                ResourceMode.Dynamic)> <Global.Braretix.Gpl.Model.Configuration.Common.ResourceConfigurationInfo("LightOutput")> <Global.Braretix.Gpl.Model.Configuration.ResourceBlockInfo(GetType(Shapes.Blocks.ShortStack.ShortStackLightOutput))> <PointTypeId(21)> Public Class ShortStackLightOutputResource
         Inherits ShortStackObjectResource
         Implements INetworkVariableModifiableValue
         Implements ISynchronizationManagerResource

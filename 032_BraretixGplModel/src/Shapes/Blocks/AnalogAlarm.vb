@@ -8,7 +8,7 @@ Namespace Shapes.Blocks
     <Serializable(), ContextualHelp(112)> _
     Public Class AnalogAlarm
         Inherits CompositeBlock
-        Implements ISelfResourceManageable, IInternalTimerUser
+        Implements ISelfResourceManageable
 
         ''' <summary>
         ''' Not serialized, so every instance, including a deserialized one, starts from the True

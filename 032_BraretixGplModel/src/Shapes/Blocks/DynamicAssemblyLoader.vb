@@ -1,4 +1,4 @@
-#If DEBUG Then
+#If True Then
 
 Imports Braretix.Gpl.Model.Shapes.Blocks
 Imports System.ComponentModel

@@ -49,7 +49,7 @@ Namespace Shapes.Blocks
         End Property
 
         <Browsable(False)>
-        Public ReadOnly Property InternalTimerIndexProperty As LimitedResourceProperty Implements IInternalTimerUser.InternalTimerIndexProperty
+        Public ReadOnly Property InternalTimerIndexProperty As LimitedResourceProperty
             Get
                 ' The cast relies on CreateProperties registering "InternalTimerIndex" as a
                 ' LimitedResourceProperty; renaming either side breaks this lookup.

@@ -18,7 +18,7 @@ Namespace Shapes.Blocks
     Public Class StartStopDelay
         Inherits CompositeBlock
         Implements ISelfResourceManageable
-        Implements Braretix.Shared.CS.Tools.IInternalTimerUser
+        Implements IInternalTimerUser
 
 #Region "Private Fields"
 
@@ -90,7 +90,7 @@ Namespace Shapes.Blocks
         End Property
 
         <Browsable(False)>
-        Public Property InternalTimerIndex() As Integer
+        Public Property InternalTimerIndex() As Integer Implements IInternalTimerUser.InternalTimerIndex
 
             Get
                 Return CInt(InternalTimerIndexProperty.Value)

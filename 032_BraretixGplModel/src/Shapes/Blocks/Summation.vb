@@ -17,7 +17,7 @@ Namespace Shapes.Blocks
    <ContextualHelpAttribute(159)>
    Public Class Summation
       Inherits CompositeBlock
-      Implements ISelfResourceManageable, IInternalTimerUser
+      Implements ISelfResourceManageable
 
       ''' <summary>
       ''' The internal network is built in code, not loaded from a template, so everything below

@@ -7,7 +7,7 @@ Namespace Configuration.ShortStack.ViewModel
     ''' <summary>
     ''' Links this view model to the ShortStackDiffPressure block type.
     ''' </summary>
-    <Shapes.Blocks.ResourceBlockInfo(GetType(ShortStackDiffPressure))>
+    <Configuration.ResourceBlockInfo(GetType(ShortStackDiffPressure))>
     Public Class ShortStackVavDiffPressureResourceViewModel
         Inherits ShortStackResourceViewModel
 

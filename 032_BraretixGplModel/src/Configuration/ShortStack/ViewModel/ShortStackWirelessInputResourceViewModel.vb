@@ -12,7 +12,7 @@ Namespace Configuration.ShortStack.ViewModel
     ''' Builds its editable properties from the device's input description (InputResourceInfo), not
     ''' from fixed members. Only the properties declared below show up by name.
     ''' </summary>
-    <Shapes.Blocks.ResourceBlockInfo(GetType(ShortStackWirelessModule))>
+    <Configuration.ResourceBlockInfo(GetType(ShortStackWirelessModule))>
     Public Class ShortStackWirelessInputResourceViewModel
         Inherits ShortStackCommonResourceUserViewModel
 
