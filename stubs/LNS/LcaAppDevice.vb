@@ -1,0 +1,333 @@
+' Stand-in for the Echelon LNS object server COM library (Echelon.LNS.Interop), which can't be had here:
+' in-memory application devices with their interface (LonMark objects, network variables, configuration
+' properties, message tags) and files.
+Imports System.Runtime.InteropServices
+
+Namespace Echelon.LNS.Interop
+
+    Public Class LcaAppDevice
+        Inherits LcaObject
+
+        Private m_MessagePoint As LcaMsgMonitorPoint
+
+        Public Property SubnetId As Integer
+        Public Property NodeId As Integer
+        Public Property NeuronId As String = String.Empty
+        ''' <summary>LNS device state: 2 unconfigured, 3 applicationless, 4 configured online, 6 offline.</summary>
+        Public Property State As Short = 4
+        Public Property HasBeenCommissioned As Boolean
+        Public Property AppImagePath As String = String.Empty
+        Public Property DeviceTemplate As LcaDeviceTemplate
+        Public ReadOnly Property [Interface] As New LcaInterface
+        Public ReadOnly Property Extensions As New LcaExtensions
+        Friend ReadOnly Property Files As New Dictionary(Of Integer, Byte())
+
+        Friend Function GetFile(index As Integer) As Byte()
+            Dim file As Byte() = Nothing
+            If Not Files.TryGetValue(index, file) Then file = New Byte() {}
+            Return file
+        End Function
+
+        Public Sub Commission()
+            If String.IsNullOrEmpty(NeuronId) Then Throw New COMException("The device '" & Name & "' has no Neuron ID.", &H80040000 Or 4030)
+            HasBeenCommissioned = True
+            State = 4
+        End Sub
+
+        Public Sub DeCommission()
+            HasBeenCommissioned = False
+            State = 2
+        End Sub
+
+        ''' <summary>Loads the application image set in AppImagePath: the device becomes configured.</summary>
+        Public Sub Load()
+            If Not IO.File.Exists(AppImagePath) Then Throw New COMException("The image '" & AppImagePath & "' was not found.", &H80040000 Or 4150)
+            State = 4
+        End Sub
+
+        Public Sub Reset()
+            If Not HasBeenCommissioned Then Throw New COMException("The device '" & Name & "' is not commissioned.", &H80040000 Or 4031)
+        End Sub
+
+        Public Sub Upgrade(template As Object, options As Object)
+            DeviceTemplate = CType(template, LcaDeviceTemplate)
+            [Interface].CopyFrom(DeviceTemplate.Interface)
+        End Sub
+
+        ''' <summary>The device's explicit message point.</summary>
+        Public Function GetMessagePoint(options As Object) As LcaMsgMonitorPoint
+            If m_MessagePoint Is Nothing Then m_MessagePoint = New LcaMsgMonitorPoint With {.Name = Name, .Device = Me}
+            Return m_MessagePoint
+        End Function
+    End Class
+
+    Public Class LcaInterface
+        Inherits LcaObject
+
+        Public ReadOnly Property LonMarkObjects As New LcaLonMarkObjects
+        Public ReadOnly Property NetworkVariables As New LcaNetworkVariables
+        Public ReadOnly Property MessageTags As New LcaCollection(Of LcaMessageTag)
+
+        ''' <summary>Rebuilds this interface as a copy of another (a device from its template).</summary>
+        Friend Sub CopyFrom(source As LcaInterface)
+            LonMarkObjects.Clear()
+            NetworkVariables.Clear()
+            Dim copies As New Dictionary(Of LcaNetworkVariable, LcaNetworkVariable)
+            For Each nv As LcaNetworkVariable In source.NetworkVariables
+                Dim copy As LcaNetworkVariable = nv.Clone()
+                copies.Add(nv, copy)
+                NetworkVariables.Append(copy)
+            Next
+            For Each lmo As LcaLonMarkObject In source.LonMarkObjects
+                Dim copy As New LcaLonMarkObject With {.Name = lmo.Name, .ProgrammaticName = lmo.ProgrammaticName, .Index = lmo.Index, .TypeIndex = lmo.TypeIndex}
+                For Each nv As LcaNetworkVariable In lmo.NetworkVariables
+                    copy.NetworkVariables.Append(copies(nv))
+                Next
+                For Each cp As LcaConfigProperty In lmo.ConfigProperties
+                    copy.ConfigProperties.Append(cp.Clone())
+                Next
+                LonMarkObjects.Append(copy)
+            Next
+        End Sub
+    End Class
+
+    Public Class LcaLonMarkObjects
+        Inherits LcaCollection(Of LcaLonMarkObject)
+
+        Public Function ItemByProgrammaticName(name As String) As LcaLonMarkObject
+            For Each lmo As LcaLonMarkObject In m_Items
+                If lmo.ProgrammaticName = name Then Return lmo
+            Next
+            Throw LcaObject.NotFound("LonMark object '" & name & "'")
+        End Function
+
+        Friend Sub Clear()
+            m_Items.Clear()
+        End Sub
+    End Class
+
+    Public Class LcaNetworkVariables
+        Inherits LcaCollection(Of LcaNetworkVariable)
+
+        Public Function ItemByProgrammaticName(name As String) As LcaNetworkVariable
+            For Each nv As LcaNetworkVariable In m_Items
+                If nv.ProgrammaticName = name Then Return nv
+            Next
+            Throw LcaObject.NotFound("Network variable '" & name & "'")
+        End Function
+
+        Friend Sub Clear()
+            m_Items.Clear()
+        End Sub
+    End Class
+
+    Public Class LcaObjectStatus
+        Public Property Summary As Integer
+    End Class
+
+    Public Class LcaLonMarkObject
+        Inherits LcaObject
+
+        Public Property ProgrammaticName As String = String.Empty
+        Public Property Index As Integer
+        Public Property TypeIndex As Integer
+        Public ReadOnly Property NetworkVariables As New LcaNetworkVariables
+        Public ReadOnly Property ConfigProperties As New LcaConfigProperties
+        Public ReadOnly Property Extensions As New LcaExtensions
+        Public ReadOnly Property ComponentApps As New LcaComponentApps
+        Public ReadOnly Property Status As New LcaObjectStatus
+
+        Public Sub New()
+            ComponentApps.Parent = Me
+        End Sub
+
+        ''' <summary>LonMark object request: 2 disable, 3 enable; the status summary keeps the disabled bit.</summary>
+        Public WriteOnly Property Request As Short
+            Set(value As Short)
+                Select Case value
+                    Case 2 : Status.Summary = Status.Summary Or 1
+                    Case 3 : Status.Summary = Status.Summary And Not 1
+                End Select
+            End Set
+        End Property
+    End Class
+
+    Public Class LcaTypeSpec
+        Public Property ProgramId As String = String.Empty
+        Public Property Scope As Short
+        Public Property TypeName As String = String.Empty
+        Public Property IsComplete As Boolean
+
+        ''' <summary>A type spec is complete once it names a program ID and a type.</summary>
+        Public Sub Lookup()
+            IsComplete = Not String.IsNullOrEmpty(ProgramId) AndAlso Not String.IsNullOrEmpty(TypeName)
+        End Sub
+    End Class
+
+    Public Class LcaNetworkVariable
+        Inherits LcaObject
+
+        Friend Value As Byte() = New Byte() {}
+        Private m_TypeSpec As New LcaTypeSpec
+
+        Public Property ProgrammaticName As String = String.Empty
+        Public Property Index As Integer
+        ''' <summary>0 input, 1 output.</summary>
+        Public Property Direction As Integer
+        Public Property Selector As Integer
+        Public Property SnvtId As Integer
+        Public Property Length As Integer
+        Public Property MaxLength As Integer
+        Public Property LonMarkObjectNumber As Integer = -1
+        Public Property LonMarkMemberIndex As Integer = -1
+        ''' <summary>0 not changeable, 1 changeable, 2 changeable with SI data.</summary>
+        Public Property ChangeableTypeSupport As Integer
+        Public Property DsFormatType As String = String.Empty
+        Public Property DsIsDefaultFormat As Boolean = True
+        Public Property DsPause As Boolean
+        Public ReadOnly Property ConfigProperties As New LcaConfigProperties
+        Public ReadOnly Property NVHubs As New LcaNetworkVariables
+        Public ReadOnly Property NVTargets As New LcaNetworkVariables
+
+        Public ReadOnly Property IsChangeableType As Boolean
+            Get
+                Return ChangeableTypeSupport <> 0
+            End Get
+        End Property
+
+        Public ReadOnly Property AppDevice As LcaAppDevice
+            Get
+                Return FindDevice(Me)
+            End Get
+        End Property
+
+        Public Property TypeSpec As LcaTypeSpec
+            Get
+                Return m_TypeSpec
+            End Get
+            Set(value As LcaTypeSpec)
+                If Not IsChangeableType Then Throw New COMException("The type of '" & Name & "' cannot be changed.", &H80040000 Or 4070)
+                m_TypeSpec = value
+            End Set
+        End Property
+
+        Public Sub DsSaveOptions()
+        End Sub
+
+        Public Function GetDataPoint(options As Object) As LcaDataPoint
+            Return New LcaDataPoint(Function() Value, AddressOf SetValue)
+        End Function
+
+        Friend Sub SetValue(bytes As Byte())
+            Dim changed As Boolean = Not bytes.SequenceEqual(Value)
+            Value = bytes
+            If changed Then LcaMonitorSet.NotifyNvChanged(Me)
+        End Sub
+
+        Friend Function Clone() As LcaNetworkVariable
+            Dim copy As LcaNetworkVariable = CType(MemberwiseClone(), LcaNetworkVariable)
+            copy.Value = CType(Value.Clone(), Byte())
+            Return copy
+        End Function
+
+        Friend Shared Function FindDevice(nv As LcaNetworkVariable) As LcaAppDevice
+            If LcaObjectServer.Current Is Nothing Then Return Nothing
+            For Each network As LcaNetwork In LcaObjectServer.Current.Networks
+                For Each system As LcaSystem In network.Systems
+                    Dim device As LcaAppDevice = FindDevice(system.Subsystems, nv)
+                    If device IsNot Nothing Then Return device
+                Next
+            Next
+            Return Nothing
+        End Function
+
+        Private Shared Function FindDevice(subsystems As LcaCollection(Of LcaSubsystem), nv As LcaNetworkVariable) As LcaAppDevice
+            For Each subsystem As LcaSubsystem In subsystems
+                For Each device As LcaAppDevice In subsystem.AppDevices
+                    For Each candidate As LcaNetworkVariable In device.Interface.NetworkVariables
+                        If candidate Is nv Then Return device
+                    Next
+                Next
+                Dim found As LcaAppDevice = FindDevice(subsystem.Subsystems, nv)
+                If found IsNot Nothing Then Return found
+            Next
+            Return Nothing
+        End Function
+    End Class
+
+    Public Class LcaConfigProperties
+        Inherits LcaCollection(Of LcaConfigProperty)
+    End Class
+
+    ''' <summary>A configuration property; array elements are numbered from 0, each ByteLength / Dimension bytes long.</summary>
+    Public Class LcaConfigProperty
+        Inherits LcaObject
+
+        Friend Value As Byte() = New Byte() {}
+
+        Public Property TypeIndex As Integer
+        ''' <summary>The file scope of the type.</summary>
+        Public Property Mode As Integer
+        Public Property ByteLength As Integer
+        Public Property Dimension As Integer = 1
+        Public Property FlagsByte As Integer
+        Public Property FormatName As String = String.Empty
+
+        Private ReadOnly Property ElementLength As Integer
+            Get
+                Return ByteLength \ Math.Max(1, Dimension)
+            End Get
+        End Property
+
+        Private Function GetElement(index As Integer) As Byte()
+            Dim result(ElementLength - 1) As Byte
+            Array.Copy(Value, index * ElementLength, result, 0, Math.Min(ElementLength, Math.Max(0, Value.Length - index * ElementLength)))
+            Return result
+        End Function
+
+        Private Sub SetElement(index As Integer, bytes As Byte())
+            If Value.Length < ByteLength Then ReDim Preserve Value(ByteLength - 1)
+            Array.Copy(bytes, 0, Value, index * ElementLength, Math.Min(ElementLength, bytes.Length))
+        End Sub
+
+        Public Function GetDataPoint(index As Integer, options As Integer) As LcaDataPoint
+            Return New LcaDataPoint(Function() GetElement(index), Sub(bytes) SetElement(index, bytes))
+        End Function
+
+        Public Function GetRawValues(index As Integer, count As Integer) As Object
+            Return LcaDataPoint.ToComArray(GetElement(index))
+        End Function
+
+        Public Function GetRawValuesFromDevice(index As Integer, count As Integer) As Object
+            Return GetRawValues(index, count)
+        End Function
+
+        Public Sub SetRawValues(index As Integer, count As Integer, values As Object)
+            SetElement(index, LcaDataPoint.FromComArray(CType(values, Array)))
+        End Sub
+
+        Friend Function Clone() As LcaConfigProperty
+            Dim copy As LcaConfigProperty = CType(MemberwiseClone(), LcaConfigProperty)
+            copy.Value = CType(Value.Clone(), Byte())
+            Return copy
+        End Function
+    End Class
+
+    Public Class LcaMessageTag
+        Inherits LcaObject
+
+        Private ReadOnly m_Targets As New List(Of LcaMessageTag)
+        Private m_Connected As New List(Of LcaMessageTag)
+
+        Public Sub AddTarget(target As Object)
+            m_Targets.Add(CType(target, LcaMessageTag))
+        End Sub
+
+        ''' <summary>Binds the tag to the targets added since the last Connect.</summary>
+        Public Sub Connect()
+            m_Connected.AddRange(m_Targets)
+            m_Targets.Clear()
+        End Sub
+    End Class
+
+End Namespace
