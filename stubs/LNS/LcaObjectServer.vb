@@ -4,7 +4,6 @@ Imports System.Runtime.InteropServices
 
 Namespace Echelon.LNS.Interop
 
-    <ProgId("LonWorksObjects.ObjectServer")>
     Public Class LcaObjectServer
         Inherits LcaObject
 
