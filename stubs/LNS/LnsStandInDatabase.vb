@@ -9,7 +9,7 @@
 '                 state="4" commissioned="true" template="Dev1Template" hostSelect="0">
 '           <LonMarkObject name="Node" programmaticName="NodeObject" index="0" typeIndex="0">
 '             <Nv name="nviRequest" programmaticName="nviRequest" index="0" direction="0" selector="16383"
-'                 snvtId="92" length="2" changeable="0" value="0000"/>
+'                 snvtId="92" length="2" changeable="0" format="#0000000000000000[0].SNVT_switch" value="0000"/>
 '             <Cp name="nciLocation" typeIndex="17" scope="0" length="31" dimension="1" value=""/>
 '           </LonMarkObject>
 '           <Nv .../>  <MessageTag name="msg_out"/>  <File index="1" value="0102"/>
@@ -124,6 +124,7 @@ Namespace Echelon.LNS.Interop
                 .Length = length,
                 .MaxLength = length,
                 .ChangeableTypeSupport = Number(element, "changeable"),
+                .DsFormatType = Text(element, "format"),
                 .LonMarkObjectNumber = objectNumber,
                 .LonMarkMemberIndex = memberIndex,
                 .Value = value}
