@@ -136,23 +136,10 @@ Namespace Echelon.LNS.Interop
             m_IsOpen = False
         End Sub
 
-        Public ReadOnly Property CanAccessDeviceData As Boolean
-            Get
-                Return m_IsOpen AndAlso Systems.Count > 0 AndAlso Systems(1).MgmtMode = 0
-            End Get
-        End Property
-
         Public Function CreateTemporaryMonitorSet() As LcaMonitorSet
             Dim monitorSet As New LcaMonitorSet With {.Parent = Me}
             m_MonitorSets.Add(monitorSet)
             Return monitorSet
-        End Function
-
-        Public Function GetDeviceTemplate(programId As String) As LcaDeviceTemplate
-            For Each template As LcaDeviceTemplate In Systems(1).TemplateLibrary.DeviceTemplates
-                If String.Equals(template.ProgramId, programId, StringComparison.OrdinalIgnoreCase) Then Return template
-            Next
-            Return Nothing
         End Function
     End Class
 
