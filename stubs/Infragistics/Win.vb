@@ -29,6 +29,8 @@ Namespace Infragistics.Win
         GlassBottom20
         GlassBottom37
         GlassBottom50
+        VerticalContinuous
+        HorizontalContinuous
     End Enum
     Public Enum UIElementBorderStyle
         [Default]
@@ -61,6 +63,7 @@ Namespace Infragistics.Win
         WindowsVista
         Office2007RibbonButton
         Office2010Button
+        Office2010ToolbarButton
     End Enum
     Public Enum ButtonDisplayStyle
         Always
@@ -215,6 +218,42 @@ Namespace Infragistics.Win
             Name = Nothing : SizeInPoints = 0 : Bold = DefaultableBoolean.Default : Italic = DefaultableBoolean.Default
             Underline = DefaultableBoolean.Default : Strikeout = DefaultableBoolean.Default
         End Sub
+        Public Property BoldAsString As String
+            Get
+                Return Bold.ToString()
+            End Get
+            Set(value As String)
+                Bold = ParseBoolean(value)
+            End Set
+        End Property
+        Public Property ItalicAsString As String
+            Get
+                Return Italic.ToString()
+            End Get
+            Set(value As String)
+                Italic = ParseBoolean(value)
+            End Set
+        End Property
+        Public Property UnderlineAsString As String
+            Get
+                Return Underline.ToString()
+            End Get
+            Set(value As String)
+                Underline = ParseBoolean(value)
+            End Set
+        End Property
+        Public Property StrikeoutAsString As String
+            Get
+                Return Strikeout.ToString()
+            End Get
+            Set(value As String)
+                Strikeout = ParseBoolean(value)
+            End Set
+        End Property
+        Private Shared Function ParseBoolean(value As String) As DefaultableBoolean
+            If String.IsNullOrEmpty(value) Then Return DefaultableBoolean.Default
+            Return CType([Enum].Parse(GetType(DefaultableBoolean), value, True), DefaultableBoolean)
+        End Function
     End Class
 
     Public MustInherit Class AppearanceBase
@@ -263,6 +302,38 @@ Namespace Infragistics.Win
             BackColorDisabled = source.BackColorDisabled : ForeColorDisabled = source.ForeColorDisabled
             FontData = New FontData()
         End Sub
+        Public Property TextHAlignAsString As String
+            Get
+                Return TextHAlign.ToString()
+            End Get
+            Set(value As String)
+                TextHAlign = CType([Enum].Parse(GetType(HAlign), value, True), HAlign)
+            End Set
+        End Property
+        Public Property TextVAlignAsString As String
+            Get
+                Return TextVAlign.ToString()
+            End Get
+            Set(value As String)
+                TextVAlign = CType([Enum].Parse(GetType(VAlign), value, True), VAlign)
+            End Set
+        End Property
+        Public Property ImageHAlignAsString As String
+            Get
+                Return ImageHAlign.ToString()
+            End Get
+            Set(value As String)
+                ImageHAlign = CType([Enum].Parse(GetType(HAlign), value, True), HAlign)
+            End Set
+        End Property
+        Public Property ImageVAlignAsString As String
+            Get
+                Return ImageVAlign.ToString()
+            End Get
+            Set(value As String)
+                ImageVAlign = CType([Enum].Parse(GetType(VAlign), value, True), VAlign)
+            End Set
+        End Property
     End Class
 
     Public Enum Alpha
@@ -334,6 +405,8 @@ Namespace Infragistics.Win
 
 #Region "Value lists"
     Public Interface IValueList
+        Function GetValue(text As String, ByRef index As Integer) As Object
+        Function GetText(dataValue As Object, ByRef index As Integer) As String
     End Interface
 
     ''' <summary>One entry of a value list: a data value and the text shown for it.</summary>
@@ -406,6 +479,10 @@ Namespace Infragistics.Win
             MyBase.ClearItems()
             Changed?.Invoke()
         End Sub
+        ' True when an item holds the value as its data value or shows it as its text.
+        Public Overloads Function Contains(value As Object) As Boolean
+            Return Me.Any(Function(i) Object.Equals(i.DataValue, value) OrElse (TypeOf value Is String AndAlso String.Equals(i.DisplayText, CStr(value))))
+        End Function
     End Class
 
     Public Class ValueList
@@ -422,6 +499,29 @@ Namespace Infragistics.Win
         Public Property MaxDropDownItems As Integer = 8
         Public Property SelectedIndex As Integer = -1
         Public Property Appearance As AppearanceBase = New Appearance()
+        Public Property SelectedItem As ValueListItem
+            Get
+                If SelectedIndex < 0 OrElse SelectedIndex >= ValueListItems.Count Then Return Nothing
+                Return ValueListItems(SelectedIndex)
+            End Get
+            Set(value As ValueListItem)
+                SelectedIndex = If(value Is Nothing, -1, ValueListItems.IndexOf(value))
+            End Set
+        End Property
+        ' The data value of the item showing the text (index -1 and Nothing when none does).
+        Public Function GetValue(text As String, ByRef index As Integer) As Object Implements IValueList.GetValue
+            index = FindStringExact(text)
+            Return If(index < 0, Nothing, ValueListItems(index).DataValue)
+        End Function
+        ' The text of the item holding the data value (index -1 and Nothing when none does).
+        Public Function GetText(dataValue As Object, ByRef index As Integer) As String
+            Dim item = ValueListItems.ValueListItemFromValue(dataValue)
+            index = If(item Is Nothing, -1, ValueListItems.IndexOf(item))
+            Return If(item Is Nothing, Nothing, item.DisplayText)
+        End Function
+        Private Function GetText1(dataValue As Object, ByRef index As Integer) As String Implements IValueList.GetText
+            Return GetText(dataValue, index)
+        End Function
         Public Function FindByDataValue(value As Object) As ValueListItem
             Return ValueListItems.ValueListItemFromValue(value)
         End Function
@@ -526,6 +626,30 @@ Namespace Infragistics.Win
 
         Public Overridable Sub Dispose() Implements IDisposable.Dispose
         End Sub
+        Public Property LastElementEntered As UIElement
+        Public Event ElementClick As EventHandler(Of UIElementEventArgs)
+        Protected Sub OnElementClick()
+            RaiseEvent ElementClick(Me, New UIElementEventArgs(Me))
+        End Sub
+        Protected Overridable Sub PositionChildElements()
+        End Sub
+        Protected Overridable Function OnMouseDown(e As MouseEventArgs, adjustableArea As Boolean, ByRef captureMouseForElement As UIElement) As Boolean
+            Return False
+        End Function
+        Protected Overridable Function OnMouseUp(e As MouseEventArgs) As Boolean
+            Return False
+        End Function
+        Public Sub DirtyChildElements(dirty As Boolean)
+            If dirty Then
+                ChildElements.Clear()
+                PositionChildElements()
+            End If
+        End Sub
+        Public ReadOnly Property CurrentMousePosition As Point
+            Get
+                Return If(Control Is Nothing, System.Windows.Forms.Control.MousePosition, Control.PointToClient(System.Windows.Forms.Control.MousePosition))
+            End Get
+        End Property
     End Class
 
     Public Class UIElementsCollection
@@ -547,6 +671,8 @@ Namespace Infragistics.Win
             MyBase.New(parent)
             Me.Text = text
         End Sub
+        Public Property TextVAlign As VAlign
+        Public Property TextHAlign As HAlign
     End Class
 
     Public Class EmbeddableUIElementBase
@@ -649,6 +775,17 @@ Namespace Infragistics.Win
         Public Overridable Function GetControl(ownerContext As Object) As Control
             Return Nothing
         End Function
+        Public Overridable ReadOnly Property DesignMode As Boolean
+            Get
+                Return False
+            End Get
+        End Property
+        Public Overridable Function GetEditor(ownerContext As Object) As EmbeddableEditorBase
+            Return Nothing
+        End Function
+        Public Overridable Function GetEditorElement(ownerContext As Object) As EmbeddableUIElementBase
+            Return Nothing
+        End Function
     End Class
 
     Public Class DefaultEditorOwner
@@ -710,8 +847,12 @@ Namespace Infragistics.Win
         End Property
         Public Overridable Function ExitEditMode(forceExit As Boolean, applyChanges As Boolean) As Boolean
             IsInEditMode = False
+            OnAfterExitEditMode()
             Return True
         End Function
+        Protected Overridable Sub OnAfterExitEditMode()
+            RaiseEvent AfterExitEditMode(Me, EventArgs.Empty)
+        End Sub
         Public Event ValueChanged As EventHandler
         Public Event BeforeEnterEditMode As CancelEventHandler
         Public Event AfterEnterEditMode As EventHandler
@@ -732,8 +873,66 @@ Namespace Infragistics.Win
             MyBase.New(owner)
         End Sub
         Public Property SelectionStart As Integer
+            Get
+                Return SelectionStartInternal
+            End Get
+            Set(value As Integer)
+                SelectionStartInternal = value
+            End Set
+        End Property
         Public Property SelectionLength As Integer
+            Get
+                Return SelectionLengthInternal
+            End Get
+            Set(value As Integer)
+                SelectionLengthInternal = value
+            End Set
+        End Property
         Public Property SelectedText As String
+            Get
+                Return SelectedTextInternal
+            End Get
+            Set(value As String)
+                SelectedTextInternal = value
+            End Set
+        End Property
+        Private m_SelectionStart As Integer
+        Private m_SelectionLength As Integer
+        Protected Overridable Property SelectionStartInternal As Integer
+            Get
+                Return m_SelectionStart
+            End Get
+            Set(value As Integer)
+                m_SelectionStart = value
+            End Set
+        End Property
+        Protected Overridable Property SelectionLengthInternal As Integer
+            Get
+                Return m_SelectionLength
+            End Get
+            Set(value As Integer)
+                m_SelectionLength = value
+            End Set
+        End Property
+        Protected Overridable Property SelectedTextInternal As String
+            Get
+                Dim s = CurrentEditText
+                Dim start = Math.Min(Math.Max(0, m_SelectionStart), s.Length)
+                Return s.Substring(start, Math.Min(Math.Max(0, m_SelectionLength), s.Length - start))
+            End Get
+            Set(value As String)
+                Dim s = CurrentEditText
+                Dim start = Math.Min(Math.Max(0, m_SelectionStart), s.Length)
+                Dim len = Math.Min(Math.Max(0, m_SelectionLength), s.Length - start)
+                CurrentEditText = s.Substring(0, start) & value & s.Substring(start + len)
+                m_SelectionLength = If(value, String.Empty).Length
+            End Set
+        End Property
+        Protected Overridable ReadOnly Property HasOwnDefaultContextMenu As Boolean
+            Get
+                Return False
+            End Get
+        End Property
         Public Sub SelectAll()
             SelectionStart = 0
             SelectionLength = CurrentEditText.Length
@@ -748,6 +947,7 @@ Namespace Infragistics.Win
             MyBase.New(owner)
         End Sub
         Public Property DropDownStyle As DropDownStyle
+        Public Property ButtonDisplayStyle As ButtonDisplayStyle
         Public Property SelectedIndex As Integer = -1
         Public Property IsDroppedDown As Boolean
         Public Overridable Function DropDown() As Boolean
@@ -770,4 +970,14 @@ Namespace Infragistics.Win.Layout
         AllowAll
         AllowMoveAll
     End Enum
+End Namespace
+
+Namespace Infragistics.Win
+    Public Class CheckBoxUIElement
+        Inherits UIElement
+        Public Sub New(parent As UIElement)
+            MyBase.New(parent)
+        End Sub
+        Public Property CheckState As CheckState
+    End Class
 End Namespace

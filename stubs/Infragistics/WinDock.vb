@@ -86,6 +86,30 @@ Namespace Infragistics.Win.UltraWinDock
         Public Property TabWidth As Integer
         Public Property TabStyle As Integer
         Public Property DoubleClickAction As Integer
+        Public Property ActivePaneAppearance As AppearanceBase = New Appearance()
+        Public Property PaneAppearance As AppearanceBase = New Appearance()
+        Public Property SlidingGroupAppearance As AppearanceBase = New Appearance()
+        Public Property ActiveSlidingGroupAppearance As AppearanceBase = New Appearance()
+        Public Property SelectedSlidingGroupAppearance As AppearanceBase = New Appearance()
+        Public Property HotTrackingSlidingGroupAppearance As AppearanceBase = New Appearance()
+        Public Property HorizontalCaptionGrabHandleAppearance As AppearanceBase = New Appearance()
+        Public Property VerticalCaptionGrabHandleAppearance As AppearanceBase = New Appearance()
+        Public Property HasActiveSlidingGroupAppearance As Boolean = True
+        Public Property HasCaptionAppearance As Boolean = True
+        Public Property HasHorizontalCaptionGrabHandleAppearance As Boolean = True
+        Public Property HasVerticalCaptionGrabHandleAppearance As Boolean = True
+        Public Property HasHotTrackingSlidingGroupAppearance As Boolean = True
+        Public Property HasHotTrackingTabAppearance As Boolean = True
+        Public Property HasSelectedSlidingGroupAppearance As Boolean = True
+        Public Property HasSlidingGroupAppearance As Boolean = True
+        Public Property HasActiveCaptionAppearance As Boolean = True
+        Public Property HasAppearance As Boolean = True
+        Public Property HasPaneAppearance As Boolean = True
+        Public Property HasTabAppearance As Boolean = True
+        Public Property HasActiveTabAppearance As Boolean = True
+        Public Property HasSelectedTabAppearance As Boolean = True
+        Public Property HasHotTrackingCaptionAppearance As Boolean = True
+        Public Property TabAreaAppearance As AppearanceBase = New Appearance()
     End Class
 
     Public Class GroupSettings
@@ -96,6 +120,24 @@ Namespace Infragistics.Win.UltraWinDock
         Public Property SelectedItemAppearance As AppearanceBase = New Appearance()
         Public Property Appearance As AppearanceBase = New Appearance()
         Public Property Enabled As Boolean = True
+        Public Property HasAppearance As Boolean = True
+        Public Property FooterAreaAppearance As AppearanceBase = New Appearance()
+        Public Property HasFooterAreaAppearance As Boolean = True
+        Public Property HeaderAreaAppearance As AppearanceBase = New Appearance()
+        Public Property HasHeaderAreaAppearance As Boolean = True
+        Public Property HotTrackedItemAreaAppearance As AppearanceBase = New Appearance()
+        Public Property HasHotTrackedItemAreaAppearance As Boolean = True
+        Public Property ItemAppearance As AppearanceBase = New Appearance()
+        Public Property HasItemAppearance As Boolean = True
+        Public Property ItemDescriptionAreaAppearance As AppearanceBase = New Appearance()
+        Public Property HasItemDescriptionAreaAppearance As Boolean = True
+        Public Property ItemDescriptionBodyAppearance As AppearanceBase = New Appearance()
+        Public Property HasItemDescriptionBodyAppearance As Boolean = True
+        Public Property ItemDescriptionHeaderAppearance As AppearanceBase = New Appearance()
+        Public Property HasItemDescriptionHeaderAppearance As Boolean = True
+        Public Property ListHeaderAppearance As AppearanceBase = New Appearance()
+        Public Property HasListHeaderAppearance As Boolean = True
+        Public Property HasSelectedItemAppearance As Boolean = True
     End Class
 
     Public Class ControlPaneEventArgs
@@ -304,6 +346,8 @@ Namespace Infragistics.Win.UltraWinDock
             End Set
         End Property
         Public Property FloatingLocation As Point
+        Public Property DockedBefore As Guid
+        Public Property DefaultPaneSettings As New PaneSettings()
     End Class
 
     Public Class DockAreasCollection
@@ -599,11 +643,22 @@ Namespace Infragistics.Win.UltraWinDock
             For Each p In m_Panels
                 p.SendToBack()
             Next
-            For Each c In m_Host.Controls.OfType(Of Control)().Where(Function(x) TypeOf x Is ToolStrip OrElse TypeOf x Is UltraWinToolbars.UltraToolbarsDockArea OrElse TypeOf x Is StatusStrip).ToList()
+            For Each c In m_Host.Controls.OfType(Of Control)().Where(Function(x) TypeOf x Is UltraWinToolbars.UltraToolbarsDockArea OrElse TypeOf x Is StatusStrip OrElse TypeOf x Is MenuStrip).ToList()
                 c.SendToBack()
             Next
             m_Host.ResumeLayout()
         End Sub
+        Public Property UnpinnedTabAreaAppearance As AppearanceBase = New Appearance()
+        Public Property Enabled As Boolean = True
+        Public Sub PinAll()
+            For Each p In AllControlPanes() : p.Pinned = True : Next
+        End Sub
+        Public Sub UnpinAll()
+            For Each p In AllControlPanes() : p.Pinned = False : Next
+        End Sub
+        Public Property SplitterBarAppearance As AppearanceBase = New Appearance()
+        Public Event MouseEnterElement As EventHandler(Of UIElementEventArgs)
+        Public Event MouseLeaveElement As EventHandler(Of UIElementEventArgs)
     End Class
 #End Region
 
