@@ -118,8 +118,8 @@ Namespace Properties
 				Dim name As String = Me.Name
 				' Serialize and Deserialize must resolve the key the same way, or a saved
 				' expression will not be found again.
-				If Me.HasAttribute(Of Braretix.Shared.Properties.XmlElementNameAttribute)() Then
-					name = Me.GetAttribute(Of Braretix.Shared.Properties.XmlElementNameAttribute)().Name
+				If Me.HasAttribute(Of Braretix.Shared.Serialization.XmlElementNameAttribute)() Then
+					name = Me.GetAttribute(Of Braretix.Shared.Serialization.XmlElementNameAttribute)().Name
 				End If
 				info.AddValue(name, Expression.Text)
 			End If
@@ -129,8 +129,8 @@ Namespace Properties
 			MyBase.Deserialize(info)
 
 			Dim name As String = Me.Name
-			If Me.HasAttribute(Of Braretix.Shared.Properties.XmlElementNameAttribute)() Then
-				name = Me.GetAttribute(Of Braretix.Shared.Properties.XmlElementNameAttribute)().Name
+			If Me.HasAttribute(Of Braretix.Shared.Serialization.XmlElementNameAttribute)() Then
+				name = Me.GetAttribute(Of Braretix.Shared.Serialization.XmlElementNameAttribute)().Name
 			End If
 
 			Dim expressionAsText As String = String.Empty
