@@ -35,7 +35,7 @@ Public Class DynamicNetworkObject
     ''' <summary>
     ''' Gets or sets the identifier, unique within the direct owner object, of this object.
     ''' </summary>
-    Public Overridable Property Name() As String Implements INetworkObject.Name, ISupportsQueryPath.Name
+    Public Overridable Property Name() As String Implements INetworkObject.Name
         Get
             Return m_Name
         End Get
@@ -57,7 +57,7 @@ Public Class DynamicNetworkObject
     ''' <para>Gets the absolute path to this object. The path is in the form of
     ''' <code>OuterObjectName\InnerObjectName\DesiredObjectName</code>.</para>
     ''' </summary>
-    Public Overridable ReadOnly Property Path() As String Implements INetworkObject.Path, ISupportsQueryPath.Path
+    Public Overridable ReadOnly Property Path() As String Implements INetworkObject.Path
         Get
             ' A root object's path is just its name. For example, a child "B" of a root "A"
             ' gets the path "A\B".

@@ -17,7 +17,7 @@ Public MustInherit Class RootEntity
     ''' <summary>
     '''     Provides to users a friendly name for the given entity.
     ''' </summary>
-    Public MustOverride Property Name As String Implements Braretix.Shared.Tools.ISupportsQueryPath.Name
+    Public MustOverride Property Name As String
 
     ''' <summary>
     ''' Through INetworkObject the name is the programmatic name, and the setter ignores every
@@ -46,7 +46,7 @@ Public MustInherit Class RootEntity
     ''' Computed on every call by walking the owners, e.g. Root, Device and Point give "Root",
     ''' separator, "Device", separator, "Point". The root gets no leading separator.
     ''' </summary>
-    Public ReadOnly Property Path() As String Implements Braretix.Shared.Tools.ISupportsQueryPath.Path, INetworkObject.Path
+    Public ReadOnly Property Path() As String Implements INetworkObject.Path
         Get
             If Owner Is Nothing Then Return ProgrammaticName
             Return Owner.Path & DataObjectServer.ObjectPathSeparator & ProgrammaticName

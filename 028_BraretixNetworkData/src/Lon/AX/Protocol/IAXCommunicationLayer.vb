@@ -11,7 +11,7 @@ Namespace Lon.AX.Protocol
     Public Interface IAXCommunicationLayer
         Inherits IConnection
 
-        Event ConnectionLost()
+        Event ConnectionLost(sender As Object, e As EventArgs)
 
         Sub OpenConnection(serverEndPoint As IPEndPoint, authenticationCode As String)
         Sub OpenConnection(serverEndPoint As IPEndPoint, authenticationCode As String, tunnelsInfo As List(Of BcpTunnelEndPointInfo))

@@ -431,7 +431,7 @@ Namespace Lon.AX.Protocol.v2
             Return Connected
         End Function
 
-        Public Event ConnectionLost() Implements IAXCommunicationLayer.ConnectionLost
+        Public Event ConnectionLost(sender As Object, e As EventArgs) Implements IAXCommunicationLayer.ConnectionLost
 
         Public Function GetNetworkTree(ByVal startPointHandle As String, ByVal options As NetworkTreeBuildOptions) As String Implements IAXCommunicationLayer.GetNetworkTree
             Dim messageGetNetworkTree As New MessageGetNetworkTree()
@@ -804,7 +804,7 @@ Namespace Lon.AX.Protocol.v2
             ExecuteBindingCommand(objectServer, TransactionCommand.RemoveBinding, message)
         End Sub
 
-        Private Sub ExecuteBindingCommand(ByVal objectServer As AXObjectServer, ByVal command As BCPProtocol.TransactionCommand, ByVal message As Object)
+        Private Sub ExecuteBindingCommand(ByVal objectServer As AXObjectServer, ByVal command As TransactionCommand, ByVal message As Object)
             Dim encoder As New MessageEncoder()
             Dim decoder As MessageDecoder
             Dim txAction As String
@@ -815,7 +815,7 @@ Namespace Lon.AX.Protocol.v2
             'Execute tha transaction
             Dim transaction As BcpTransaction = Me.CreateTransaction(command, 0, encoder.Data, CType(Nothing, AXDevice))
 
-            txAction = CStr(IIf(command = BCPProtocol.TransactionCommand.CreateBinding, "create", "remove"))
+            txAction = CStr(IIf(command = TransactionCommand.CreateBinding, "create", "remove"))
 
             Try
                 transaction.Execute()
@@ -1182,7 +1182,7 @@ Namespace Lon.AX.Protocol.v2
                 encoder.Encode(ftpInfo)
 
                 'Read the 8k block
-                Dim transaction As BcpTransaction = Me.CreateTransaction(BCPProtocol.TransactionCommand.FtpRead, 0, encoder.Data, device)
+                Dim transaction As BcpTransaction = Me.CreateTransaction(TransactionCommand.FtpRead, 0, encoder.Data, device)
                 transaction.Execute()
 
                 'Copy the data read into the transfer object.

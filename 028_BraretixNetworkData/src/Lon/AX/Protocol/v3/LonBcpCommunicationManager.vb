@@ -62,13 +62,6 @@ Namespace Lon.AX.Protocol.v3
             Me.Connect(serverEndPoint, username, password, tunnelsInfo)
         End Sub
 
-        ''' <summary>
-        ''' The user read from the server when the connection was opened.
-        ''' </summary>
-        Private Function GetUserInfo() As BcpUser Implements IConnection.GetUserInfo
-            Return Me.User
-        End Function
-
         Private Sub CloseConnection() Implements IAXCommunicationLayer.CloseConnection
             Me.Disconnect()
         End Sub
@@ -948,7 +941,7 @@ Namespace Lon.AX.Protocol.v3
             transaction.Execute()
         End Sub
 
-        Public Function GetUserInfo() As BcpUser
+        Public Function GetUserInfo() As BcpUser Implements IConnection.GetUserInfo
             Return Me.User
         End Function
 
