@@ -64,7 +64,7 @@ Namespace Lon.Drf
     ''' <summary>
     ''' The entry stored for the resolved file type must be a T, or the cast throws.
     ''' </summary>
-    Public Function GetFileImplementation(Of T As DrfFile)() As T
+    Public Function GetFileImplementation(Of T As DrfFile)() As T Implements IXmlDrfFile.GetFileImplementation
       Return CType(m_DrfFiles(DrfFile.ResolveFileType(Of T)), T)
     End Function
 

@@ -100,7 +100,7 @@ Public NotInheritable Class DrfManager
                 Dim result As DrfCatalog = Nothing
 
                 For Each cat In Instance.m_Catalogs
-                    If cat.Type.ContainsAllFlagsOf(type) Then
+                    If EnumTools.ContainsAllFlagsOf(cat.Type, type) Then
                         result = cat
                     End If
                 Next
@@ -120,7 +120,7 @@ Public NotInheritable Class DrfManager
 
                 ' The sandbox is the XML catalog. It is dropped only when the source holds all
                 ' Mixed flags.
-                If Not includeSandbox AndAlso CatalogSource.ContainsAllFlagsOf(DrfCatalogSourceType.Mixed) Then
+                If Not includeSandbox AndAlso EnumTools.ContainsAllFlagsOf(CatalogSource, DrfCatalogSourceType.Mixed) Then
                     cats.Remove(Catalog(DrfCatalogSourceType.Xml))
                 End If
 
@@ -169,11 +169,11 @@ Public NotInheritable Class DrfManager
 
             Dim list As List(Of DrfCatalog) = New List(Of DrfCatalog)
 
-            If CatalogSource.ContainsAllFlagsOf(DrfCatalogSourceType.Xml) Then
+            If EnumTools.ContainsAllFlagsOf(CatalogSource, DrfCatalogSourceType.Xml) Then
                 list.Add(New XmlCatalog)
             End If
 
-            If CatalogSource.ContainsAllFlagsOf(DrfCatalogSourceType.Ldrf) Then
+            If EnumTools.ContainsAllFlagsOf(CatalogSource, DrfCatalogSourceType.Ldrf) Then
                 list.Add(New LdrfCatalog)
             End If
 

@@ -20,11 +20,17 @@ Namespace Lon.Drf
     ''' <summary>
     ''' Where the files of a DRF catalog come from.
     ''' </summary>
+    <Flags>
     Public Enum DrfCatalogSourceType
-        Ldrf
-        Xml
-        Mixed
-        Local
+        Ldrf = 1
+        Xml = 2
+        Mixed = Ldrf Or Xml
+        Local = 4
+        ' Names the callers use for the same sources: the LonWorks global catalog is made of LDRF files.
+        [Global] = Ldrf
+        DrfFiles = Ldrf
+        XmlOnly = Xml
+        XmlFolders = Xml
     End Enum
 
     ''' <summary>

@@ -114,8 +114,8 @@ Public MustInherit Class TypeFile
     Protected Overridable Sub Dispose(disposing As Boolean)
         If Not m_IsDisposed Then
             If disposing Then
-                m_Types(TypeTreeSource.Configuration).Clear()
-                m_Types(TypeTreeSource.Actions).Clear()
+                m_Types(TypeTreeSource.ConfigurationProperty).Clear()
+                m_Types(TypeTreeSource.NetworkVariable).Clear()
             End If
         End If
         m_IsDisposed = True

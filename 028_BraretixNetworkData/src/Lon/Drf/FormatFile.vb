@@ -202,7 +202,7 @@ Namespace Lon.Drf
             ' this file's scope and program ID.
             ReadFile()
             Dim types As New FormatCollection(Me)
-            For Each root As TreeNodeBase In Me.TypeFile.Item(TypeTreeSource.NetworkVariable).Values
+            For Each root As TreeNodeBase In Me.TypeFile(TypeTreeSource.NetworkVariable).Values
                 If String.IsNullOrEmpty(root.Name) = False Then
                     types.Add(New TypeFormatInfo(root.Name, Me.Scope, Me.ProgramId))
                 End If
@@ -215,7 +215,7 @@ Namespace Lon.Drf
             ' file's scope and program ID.
             ReadFile()
             Dim types As New FormatCollection(Me)
-            For Each root As TreeNodeBase In Me.TypeFile.Item(TypeTreeSource.ConfigurationProperty).Values
+            For Each root As TreeNodeBase In Me.TypeFile(TypeTreeSource.ConfigurationProperty).Values
                 If String.IsNullOrEmpty(root.Name) = False Then
                     types.Add(New TypeFormatInfo(root.Name, Me.Scope, Me.ProgramId))
                 End If

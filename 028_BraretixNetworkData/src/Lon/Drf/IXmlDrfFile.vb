@@ -13,6 +13,8 @@ Namespace Lon.Drf
 
         ReadOnly Property Name() As String
 
+        Function GetFileImplementation(Of T As DrfFile)() As T
+
     End Interface
 
     ''' <summary>

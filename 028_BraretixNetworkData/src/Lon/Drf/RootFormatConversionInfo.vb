@@ -184,7 +184,7 @@ Namespace Lon.Drf
         ''' With no entry for the field, the value comes back unchanged; the root multiplier and
         ''' offset are not applied. fieldName must not be Nothing.
         ''' </summary>
-        Public Function ConvertValueFromBase(ByVal value As Double, ByVal fieldName As String) As Double
+        Public Overloads Function ConvertValueFromBase(ByVal value As Double, ByVal fieldName As String) As Double
             If m_Fields Is Nothing Then
                 Return value
             End If
@@ -195,7 +195,7 @@ Namespace Lon.Drf
             Return fieldInfo.ConvertValueFromBase(value)
         End Function
 
-        Public Function ConvertValueToBase(ByVal value As Double, ByVal fieldName As String) As Double
+        Public Overloads Function ConvertValueToBase(ByVal value As Double, ByVal fieldName As String) As Double
             If m_Fields Is Nothing Then
                 Return value
             End If

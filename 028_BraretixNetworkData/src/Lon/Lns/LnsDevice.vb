@@ -230,7 +230,7 @@ Namespace Lon.Lns
             Me.m_HasBeenInitializedWithTemplate = True
         End Sub
 
-        Friend Overrides Function IsChildValidInCollection(Of T As {New, ILonMarkEntity})(ByVal collection As GenericNetworkObjectCollection(Of T), ByVal child As INetworkObject) As Boolean
+        Friend Overrides Function IsChildValidInCollection(Of T As INetworkObject)(ByVal collection As GenericNetworkObjectCollection(Of T), ByVal child As INetworkObject) As Boolean
             ' Network variables that belong to a LonMark object are left out of the device-level
             ' list. The child must be an LnsNetworkVariable, or the cast throws.
             If collection Is Me.m_NetworkVariables AndAlso CType(child, LnsNetworkVariable).IsUnderLonMarkObject Then Return False

@@ -139,7 +139,7 @@ Namespace Lon.Lns
 #End Region
 
 #Region "Methods"
-        Friend Overrides Function IsChildValidInCollection(Of T As {New, ILonMarkEntity})(ByVal collection As GenericNetworkObjectCollection(Of T), ByVal child As INetworkObject) As Boolean
+        Friend Overrides Function IsChildValidInCollection(Of T As INetworkObject)(ByVal collection As GenericNetworkObjectCollection(Of T), ByVal child As INetworkObject) As Boolean
             ' Network variables that belong to a LonMark object are left out of the template-level
             ' list. The child must be an LnsNetworkVariable, or the cast throws.
             If collection Is Me.m_NetworkVariables AndAlso CType(child, LnsNetworkVariable).IsUnderLonMarkObject Then Return False

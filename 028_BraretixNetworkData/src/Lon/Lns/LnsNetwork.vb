@@ -493,7 +493,7 @@ Namespace Lon.Lns
         End Sub
 
 
-        Friend Overrides Function IsChildValidInCollection(Of T As NetworkObject)(ByVal collection As GenericNetworkObjectCollection(Of T), ByVal child As INetworkObject) As Boolean
+        Friend Overrides Function IsChildValidInCollection(Of T As INetworkObject)(ByVal collection As GenericNetworkObjectCollection(Of T), ByVal child As INetworkObject) As Boolean
             ' Folders named ALL or Discovered, in any letter case, are never accepted into
             ' DeviceFolders.
             If collection Is m_DeviceFolders AndAlso _

@@ -432,7 +432,7 @@ Namespace Lon.Lns
 			End Try
 		End Sub
 
-		Public Overrides Sub ChangeFormat(ByVal newFormat As Braretix.Network.Data.TypeFormatInfo, ByVal permanent As Boolean)
+		Public Overrides Sub ChangeFormat(ByVal newFormat As Braretix.Network.Data.Lon.TypeFormatInfo, ByVal permanent As Boolean)
 			' A non-Nothing format whose root size differs from Length is silently ignored.
 			' Nothing passes through and clears the format.
 			If newFormat IsNot Nothing AndAlso (newFormat.TypeRootNode Is Nothing OrElse newFormat.TypeRootNode.NodeInfo.Size <> Length) Then
@@ -494,7 +494,7 @@ Namespace Lon.Lns
 			End Try
 		End Sub
 
-		Public Overrides Sub ChangeType(ByVal newType As Braretix.Network.Data.TypeFormatInfo, ByVal writeSIData As Boolean)
+		Public Overrides Sub ChangeType(ByVal newType As Braretix.Network.Data.Lon.TypeFormatInfo, ByVal writeSIData As Boolean)
 			If (newType Is Nothing) Then
 				Exit Sub
 			End If
