@@ -47,6 +47,28 @@ Public Enum NetworkTreeBuildOptions
     <System.ComponentModel.Description("bcp")>
     IsBcpDevice = &H800
 
+    ' LON device and network attributes of the tree.
+    <System.ComponentModel.Description("pid")>
+    ProgramId = &H1000
+
+    <System.ComponentModel.Description("nid")>
+    NeuronId = &H2000
+
+    <System.ComponentModel.Description("com")>
+    Commissionned = &H4000
+
+    <System.ComponentModel.Description("sub")>
+    LonworksSubnetId = &H8000
+
+    <System.ComponentModel.Description("node")>
+    LonworksNodeId = &H10000
+
+    <System.ComponentModel.Description("lmos")>
+    LonMarkObjectCount = &H20000
+
+    <System.ComponentModel.Description("ni")>
+    NetworkInterfaceName = &H40000
+
     ''' <summary>
     ''' &amp;HFFF is the Or of the twelve bits &amp;H1 to &amp;H800; a new bit above &amp;H800 is
     ''' left out unless All is widened.

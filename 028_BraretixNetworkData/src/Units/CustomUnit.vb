@@ -9,7 +9,7 @@ Namespace Units
         ''' Define a Custom unit with a name.
         ''' </summary>
         Public Sub New(name As String, shortName As String)
-            MyBase.New(New UnitGroup(), name, shortName, EngineeringUnits.Custom, 1, 0, Network.Data.MeasurementSystem.Metric)
+            MyBase.New(New UnitGroup(), name, shortName, EngineeringUnits.Custom, 1, 0, MeasurementSystem.Metric)
         End Sub
 
         '''<summary>

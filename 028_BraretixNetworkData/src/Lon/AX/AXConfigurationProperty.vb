@@ -16,6 +16,20 @@ Namespace Lon.AX
         Inherits ConfigurationProperty
         Implements IAXEntity
 
+        ' Fields the members below read and write.
+        Private m_DefaultFormatName As String
+        Private m_DefaultValue() As Byte
+        Private m_Elements As List(Of ConfigurationPropertyElement)
+        Private m_Flags As ConfigurationPropertyFlags
+        Private m_Format As TypeFormatInfo
+        Private m_IsNci As Boolean
+        Private m_Length As Integer
+        Private m_MaxLength As Integer
+        Private m_Type As TypeFormatInfo
+        Private m_TypeIndex As Integer
+        Private m_TypeInherited As Boolean
+        Private m_TypeScope As Lon.Drf.FileScope
+
         ''' <summary>
         ''' Name, Flags, DefaultFormatName, IsNci, DefaultValue and Elements come only from one of
         ''' the initializers below, so they stay unset until one of them has run.

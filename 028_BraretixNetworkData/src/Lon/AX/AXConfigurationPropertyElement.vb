@@ -8,6 +8,13 @@ Namespace Lon.AX
     Public Class AXConfigurationPropertyElement
         Inherits ConfigurationPropertyElement
 
+        ' Fields the members below read and write.
+        Private m_BcsName As String
+        Private m_Format As TypeFormatInfo
+        Private m_Index As Integer
+        Private m_MemoryOffset As Integer
+        Private m_RawValue As Byte()
+
         ''' <summary>
         ''' The index is the element's current position in the owner's list, not the value given to
         ''' the constructor. It is -1 once the element has been removed.

@@ -10,6 +10,9 @@ Namespace Lon.AX
     Public Class AXDatabaseFile
         Inherits DatabaseFile
 
+        ' Fields the members below read and write.
+        Private m_Filename As String
+
         Public Overrides Property Name As String
             Get
                 ' The name is the file name given at construction. Setting it makes no server

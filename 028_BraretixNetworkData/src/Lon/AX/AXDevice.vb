@@ -22,6 +22,17 @@ Namespace Lon.AX
         Implements IAXEntity
         Implements ICustomPropertyProvider
 
+        ' Fields the members below read and write.
+        Private m_Commissionned As Boolean
+        Private m_DatabaseFiles As GenericNetworkObjectCollection(Of DatabaseFile)
+        Private m_Handle As String
+        Private m_HasBeenInitializedWithTemplate As Boolean
+        Private m_LonMarkObjects As GenericNetworkObjectCollection(Of LonMarkObject)
+        Private m_Name As String
+        Private m_NetworkVariables As GenericNetworkObjectCollection(Of NetworkVariable)
+        Private m_NeuronId As String
+        Private m_ProgramId As ProgramIdInfo
+
         Private m_State As DeviceState = DeviceState.Undefined
         ''' <summary>
         ''' Keyed by network variable index. AddNetworkVariableReference replaces any entry with the

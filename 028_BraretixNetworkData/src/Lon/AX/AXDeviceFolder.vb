@@ -9,6 +9,12 @@ Namespace Lon.AX
         Inherits LonDeviceFolder
         Implements IAXEntity
 
+        ' Fields the members below read and write.
+        Private m_DeviceFolders As GenericNetworkObjectCollection(Of DeviceFolder)
+        Private m_Devices As GenericNetworkObjectCollection(Of Device)
+        Private m_Handle As String
+        Private m_Name As String
+
 
         Public Overrides Property Name As String
             Get

@@ -11,6 +11,14 @@ Namespace Lon.AX
         Inherits LonMarkObject
         Implements IAXEntity
 
+        ' Fields the members below read and write.
+        Private m_ConfigurationProperties As GenericNetworkObjectCollection(Of ConfigurationProperty)
+        Private m_DatabaseFiles As GenericNetworkObjectCollection(Of DatabaseFile)
+        Private m_Name As String
+        Private m_NetworkVariables As GenericNetworkObjectCollection(Of NetworkVariable)
+        Private m_ProgrammaticName As String
+        Private m_TypeIndex As Integer
+
 
 #Region "Fields"
 

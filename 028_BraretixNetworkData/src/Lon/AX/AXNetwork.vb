@@ -8,6 +8,14 @@ Namespace Lon.AX
         Inherits LonNetwork
         Implements IAXEntity
 
+        ' Fields the members below read and write.
+        Private m_DatabaseFiles As GenericNetworkObjectCollection(Of DatabaseFile)
+        Private m_DeviceFolders As GenericNetworkObjectCollection(Of DeviceFolder)
+        Private m_Devices As GenericNetworkObjectCollection(Of Device)
+        Private m_Handle As String
+        Private m_InterfaceName As String
+        Private m_Name As String
+
 #Region "Nested"
 
 #End Region

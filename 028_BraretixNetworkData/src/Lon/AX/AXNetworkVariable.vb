@@ -13,6 +13,26 @@ Namespace Lon.AX
         Inherits NetworkVariable
         Implements IAXEntity
 
+        ' Fields the members below read and write.
+        Private m_BcsName As String
+        Private m_ConfigurationProperties As GenericNetworkObjectCollection(Of ConfigurationProperty)
+        Private m_ConfigurationPropertyName As String
+        Private m_Direction As NetworkVariableDirection
+        Private m_Format As TypeFormatInfo
+        Private m_FormatName As String
+        Private m_Index As Integer
+        Private m_InformationRefreshed As Boolean
+        Private m_IsChangeableType As Boolean
+        Private m_IsNci As Boolean
+        Private m_MaxLength As Integer
+        Private m_Name As String
+        Private m_ProgrammaticName As String
+        Private m_Selector As Integer
+        Private m_Type As TypeFormatInfo
+        Private m_TypeFileProgramId As ProgramIdInfo = ProgramIdInfo.Empty
+        Private m_TypeIndex As Integer
+        Private m_TypeScope As FileScope
+
 
 #Region "Fields"
 

@@ -17,6 +17,11 @@ Namespace Lon.Lns
         Inherits ConfigurationProperty
         Implements ILnsEntity
 
+        ' Fields the members below read and write.
+        Private m_Elements As List(Of ConfigurationPropertyElement)
+        Private m_Format As TypeFormatInfo
+        Private m_ProgrammaticName As String
+
 #Region " Properties "
 
         Public Overrides Property Name() As String

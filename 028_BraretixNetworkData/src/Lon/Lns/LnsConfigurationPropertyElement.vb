@@ -7,6 +7,9 @@ Namespace Lon.Lns
     Public Class LnsConfigurationPropertyElement
         Inherits ConfigurationPropertyElement
 
+        ' Fields the members below read and write.
+        Private m_Format As TypeFormatInfo
+
 #Region " Properties "
 
         ''' <summary>

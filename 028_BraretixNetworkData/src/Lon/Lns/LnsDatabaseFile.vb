@@ -12,6 +12,12 @@ Namespace Lon.Lns
     Public Class LnsDatabaseFile
         Inherits DatabaseFile
 
+        ' A file is kept in the three values of one LNS extension; the object server allows
+        ' 195000 bytes, so each value holds at most a third of it.
+        Private Const MaximumValueLength As Integer = 65000
+        ' HRESULT of the LNS error raised when an extension value was never set.
+        Private Const ErrorCodeValueNotInitialized As Integer = &H80040000 Or 4018
+
 #Region " Properties "
 
         Public Overrides Property Name() As String

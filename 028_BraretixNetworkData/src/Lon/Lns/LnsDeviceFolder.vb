@@ -11,6 +11,10 @@ Namespace Lon.Lns
         Inherits LonDeviceFolder
         Implements ILnsEntity
 
+        ' Fields the members below read and write.
+        Private m_DeviceFolders As GenericNetworkObjectCollection(Of DeviceFolder)
+        Private m_Devices As GenericNetworkObjectCollection(Of Device)
+
 #Region "Properties"
         Public Overrides Property Name() As String
             Get

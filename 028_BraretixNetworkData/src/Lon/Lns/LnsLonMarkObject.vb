@@ -9,6 +9,12 @@ Public Class LnsLonMarkObject
     Inherits LonMarkObject
     Implements ILnsEntity
 
+    ' Fields the members below read and write.
+    Private m_ConfigurationProperties As GenericNetworkObjectCollection(Of ConfigurationProperty)
+    Private m_Extensions As GenericNetworkObjectCollection(Of DatabaseFile)
+    Private m_NetworkVariables As GenericNetworkObjectCollection(Of NetworkVariable)
+    Private m_ProgrammaticName As String
+
 #Region "Private Members"
 
     Private m_LnsLonMarkObject As LcaLonMarkObject

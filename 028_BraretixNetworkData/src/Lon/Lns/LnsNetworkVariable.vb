@@ -11,6 +11,9 @@ Namespace Lon.Lns
 		Inherits NetworkVariable
 		Implements ILnsEntity, ILnsMonitorable
 
+		' Fields the members below read and write.
+		Private m_Type As TypeFormatInfo
+
 		Private m_LnsNetworkVariable As LcaNetworkVariable
 		Private m_Format As TypeFormatInfo
 		Private m_ProgrammaticName As String

@@ -8,6 +8,10 @@ Namespace Lon.Unbound
     Public Class UnboundConfigurationPropertyElement
         Inherits ConfigurationPropertyElement
 
+        ' Fields the members below read and write.
+        Private m_Index As Integer
+        Private m_RawValue As Byte()
+
 #Region "Fields"
 
         Private m_Format As TypeFormatInfo

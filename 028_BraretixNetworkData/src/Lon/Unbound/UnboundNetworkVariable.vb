@@ -8,6 +8,13 @@ Namespace Lon.Unbound
     ''' </summary>
     Public Class UnboundNetworkVariable
         Inherits NetworkVariable
+
+        ' Fields the members below read and write.
+        Private m_Direction As NetworkVariableDirection
+        Private m_Index As Integer
+        Private m_ProgrammaticName As String
+        Private m_Selector As Integer
+        Private m_StandardTypeIndex As Integer
 #Region "Fields"
 
 #Region " Format "
