@@ -754,7 +754,7 @@ Partial Public MustInherit Class DataObjectServer
         End If
     End Sub
 
-    Public Overridable Function GetInvalidDatabaseFilenameChars() As Char()
+    Public Overridable Function GetInvalidFilenameChars() As Char()
         Return GetInvalidNameChars()
     End Function
 

@@ -478,5 +478,13 @@ Namespace Lon.AX
 
 #End Region
 
+        Public Overrides Function GetDeviceByUniqueIdentifier(ByVal uid As String) As IDevice
+            ' Matches on Handle ignoring case. A uid of Nothing throws.
+            If uid.Equals(Handle, StringComparison.InvariantCultureIgnoreCase) = True Then
+                Return Me
+            End If
+            Return Nothing
+        End Function
+
     End Class
 End Namespace

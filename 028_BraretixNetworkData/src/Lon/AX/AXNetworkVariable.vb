@@ -31,7 +31,7 @@ Namespace Lon.AX
         Private m_Type As TypeFormatInfo
         Private m_TypeFileProgramId As ProgramIdInfo = ProgramIdInfo.Empty
         Private m_TypeIndex As Integer
-        Private m_TypeScope As FileScope
+        Private m_TypeScope As Drf.FileScope
 
 
 #Region "Fields"

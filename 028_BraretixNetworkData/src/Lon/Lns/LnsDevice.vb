@@ -458,5 +458,15 @@ Namespace Lon.Lns
         Private WithEvents m_LnsDevice As LcaAppDevice
 #End Region
 
+        Public Overrides Function GetDeviceByUniqueIdentifier(ByVal uid As String) As IDevice
+            ' The unique identifier of an LNS device is its LCA handle as text, compared without regard
+            ' to case.
+            If uid.Equals(Handle.ToString(), StringComparison.InvariantCultureIgnoreCase) Then
+                Return Me
+            Else
+                Return Nothing
+            End If
+        End Function
+
     End Class
 End Namespace

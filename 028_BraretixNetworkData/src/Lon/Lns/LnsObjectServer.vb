@@ -95,7 +95,7 @@ Namespace Lon.Lns
         Private WithEvents m_LnsObjectServer As LcaObjectServer
         Private m_Name As String = "LNS"
         Private m_CommunicationMode As CommunicationMode = Lns.CommunicationMode.Local
-        Private m_Networks As GenericNetworkObjectCollection(Of INetwork)
+        Private m_Networks As GenericNetworkObjectCollection(Of Network)
         Private m_NetworkInterfaces As GenericNetworkObjectCollection(Of LnsNetworkInterface)
         Private m_Extensions As GenericNetworkObjectCollection(Of DatabaseFile)
 
@@ -248,7 +248,7 @@ Namespace Lon.Lns
             End Get
         End Property
 
-        Public Overrides ReadOnly Property Networks() As GenericNetworkObjectCollection(Of INetwork)
+        Public Overrides ReadOnly Property Networks() As GenericNetworkObjectCollection(Of Network)
             Get
                 Return m_Networks
             End Get
@@ -287,7 +287,7 @@ Namespace Lon.Lns
             ' The first load of any top-level collection opens the object server through
             ' OnSubCollectionLoading.
             AddHandler loader.Loading, AddressOf Me.OnSubCollectionLoading
-            m_Networks = New GenericNetworkObjectCollection(Of INetwork)(Me, "Networks", loader)
+            m_Networks = New GenericNetworkObjectCollection(Of Network)(Me, "Networks", loader)
             SubObjects.Add(m_Networks)
 
             ' Create the network interfaces collection
