@@ -13,6 +13,9 @@ Inherits DataObjectServer
 
 	Public MustOverride ReadOnly Property Version() As System.Version
 
+    ' Application images are loaded from downloadable application binaries.
+    Public Const DefaultImageFileExtension As String = ".apb"
+
     Public MustOverride ReadOnly Property ImageFileExtension() As String
 
     Public MustOverride Property NetworkVariableDefaultPollInternal() As Integer

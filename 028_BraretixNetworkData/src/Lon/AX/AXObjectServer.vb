@@ -18,6 +18,7 @@ Namespace Lon.AX
         ''' the server.
         ''' </summary>
         Private m_Version As System.Version = New System.Version(0, 0)
+        Public Const DefaultServerName As String = "Server"
         Private m_Name As String = DefaultServerName
         Private m_ServerEndPoint As IPEndPoint
 

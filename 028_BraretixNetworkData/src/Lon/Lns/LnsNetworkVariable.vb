@@ -517,7 +517,7 @@ Namespace Lon.Lns
 						' Warnings are logged at warning severity and the type change goes on. Any
 						' other error goes to the outer handler, which logs it once.
 						If DirectCast(ObjectServer, LnsObjectServer).IsWarningMessage(ex) Then
-							ErrorManager.LogMessageBackgroundOnly(ex.Message, ex.Source, MessageSeverity.Warning)
+							ErrorManager.LogMessageBackgroundOnly(ex.Message, ex.Source, MessageSeverity.Important)
 						Else
 							' Throw exception
 							Throw

@@ -46,6 +46,8 @@ Namespace Lon.AX.Protocol.v2
 
         Private m_TransactionSequenceNumber As Integer
         Private m_Context As DeviceContext
+        Private m_ObjectServer As AXObjectServer
+        Private m_InitialDevice As AXDevice
         Private m_AuthenticationCode As String
 
         Private m_DefaultHeaderVersion As ProtocolHeaderVersion = ProtocolHeaderVersion.Version24Bytes
@@ -384,7 +386,7 @@ Namespace Lon.AX.Protocol.v2
             decoder = New MessageDecoder()
             decoder.Decode(device, transaction.ReceivedData.Data)
 
-            If Not DeviceTemplate.LonXml.LonXmlDeviceTemplateManager.IsTemplateExistsForProgramId(New ProgramIdInfo(device.ProgramId)) Then
+            If Not LonXmlDeviceTemplateManager.IsTemplateExistsForProgramId(New ProgramIdInfo(device.ProgramId)) Then
                 'Load the template for the initial device.
                 Dim dcg As New DeviceTemplateManager(m_ObjectServer)
                 dcg.ReadTemplateForContextDevice(device)
@@ -574,7 +576,7 @@ Namespace Lon.AX.Protocol.v2
                                 Dim lmObject As AXLonMarkObject = DirectCast(device.LonMarkObjects.Item(singleCPRefresh.Select), AXLonMarkObject)
                                 cp = DirectCast(lmObject.ConfigurationProperties(singleCPRefresh.FormatName), AXConfigurationProperty)
                             Else
-                                ErrorManager.LogMessage("LonMarkObject at index " & singleCPRefresh.Select & " not found.", "Error when refreshing AX configuration properties.", MessageSeverity.Error)
+                                ErrorManager.LogMessage("LonMarkObject at index " & singleCPRefresh.Select & " not found.", "Error when refreshing AX configuration properties.", MessageSeverity.Critical)
                             End If
 
                         Case ConfigurationPropertyParentType.NetworkVariable
@@ -583,7 +585,7 @@ Namespace Lon.AX.Protocol.v2
                                 Dim netVar As AXNetworkVariable = device.AllNetworkVariables.Item(singleCPRefresh.Select)
                                 cp = DirectCast(netVar.ConfigurationProperties(singleCPRefresh.FormatName), AXConfigurationProperty)
                             Else
-                                ErrorManager.LogMessage("Network Variable at index " & singleCPRefresh.Select & " not found.", "Error when refreshing AX configuration properties.", MessageSeverity.Error)
+                                ErrorManager.LogMessage("Network Variable at index " & singleCPRefresh.Select & " not found.", "Error when refreshing AX configuration properties.", MessageSeverity.Critical)
                             End If
 
                         Case ConfigurationPropertyParentType.Node
@@ -594,7 +596,7 @@ Namespace Lon.AX.Protocol.v2
                     If cp IsNot Nothing Then
                         DirectCast(cp.Elements(elementIndex), AXConfigurationPropertyElement).FastSetRawValue(singleCPRefresh.RawValue)
                     Else
-                        ErrorManager.LogMessage("The configuration property """ & singleCPRefresh.FormatName & """ not found.", "Error when refreshing AX configuration properties.", MessageSeverity.Error)
+                        ErrorManager.LogMessage("The configuration property """ & singleCPRefresh.FormatName & """ not found.", "Error when refreshing AX configuration properties.", MessageSeverity.Critical)
                     End If
 
                     lastCpName = singleCPRefresh.FormatName

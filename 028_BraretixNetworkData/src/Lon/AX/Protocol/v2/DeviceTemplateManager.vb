@@ -168,7 +168,7 @@ Namespace Lon.AX.Protocol.v2
             Dim majorProtocolVersionNumber As Integer = bytes(6)
             While currentByteIndex < bytes.Length
                 ' Read the lmo size
-                Dim lmoSize As Integer = BinaryConverter.ToInt32(bytes, currentByteIndex, Endianness.Native)
+                Dim lmoSize As Integer = BinaryConverter.ToInt32(bytes, currentByteIndex, If(BitConverter.IsLittleEndian, Endianness.LittleEndian, Endianness.BigEndian))
                 currentByteIndex += 4
 
                 ' Read the LmoInfo
@@ -196,7 +196,7 @@ Namespace Lon.AX.Protocol.v2
 
             For lmoIndex As Integer = 0 To numberOfLonMarkObjects - 1
                 ' Read the lmo size
-                Dim lmoSize As Integer = BinaryConverter.ToInt32(bytes, currentByteIndex, Endianness.Native)
+                Dim lmoSize As Integer = BinaryConverter.ToInt32(bytes, currentByteIndex, If(BitConverter.IsLittleEndian, Endianness.LittleEndian, Endianness.BigEndian))
                 currentByteIndex += 4
 
                 ' Read the LmoInfo

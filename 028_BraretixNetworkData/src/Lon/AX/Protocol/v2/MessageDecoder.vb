@@ -114,7 +114,7 @@ Namespace Lon.AX.Protocol.v2
 
             End If
 
-            Dim integerValue As Integer = BinaryConverter.ToInt32(m_Data, m_CurrentByteIndex, Endianness.Native)
+            Dim integerValue As Integer = BinaryConverter.ToInt32(m_Data, m_CurrentByteIndex, If(BitConverter.IsLittleEndian, Endianness.LittleEndian, Endianness.BigEndian))
             Me.m_CurrentByteIndex += 4
 
             ' Set the value on the member
@@ -140,7 +140,7 @@ Namespace Lon.AX.Protocol.v2
             End If
 
             ' The sign is kept when the value is widened, so the bytes FF FF decode as -1.
-            Dim shortValue As Integer = BinaryConverter.ToInt16(m_Data, m_CurrentByteIndex, Endianness.Native)
+            Dim shortValue As Integer = BinaryConverter.ToInt16(m_Data, m_CurrentByteIndex, If(BitConverter.IsLittleEndian, Endianness.LittleEndian, Endianness.BigEndian))
             Me.m_CurrentByteIndex += 2
 
             ' Set the value on the member

@@ -14,6 +14,7 @@ Partial Public Class BcpTransaction
     Private m_ReceivedData As TransactionInfo
 
     Private m_Stream As NetworkStream
+    Private m_Device As AXDevice
 
     Public ReadOnly Property DataToSend As TransactionInfo
         Get
