@@ -391,7 +391,7 @@ Namespace Lon.Lns
                 ' An interface conflict is only logged as a warning, and the open goes on with
                 ' whatever binding the system has.
                 If (DirectCast(Me.ObjectServer, LnsObjectServer).IsInterfaceConflict(ex)) Then
-                    ErrorManager.LogMessageBackgroundOnly(ex.Message, ex.Source, MessageSeverity.Warning)
+                    ErrorManager.LogMessageBackgroundOnly(ex.Message, ex.Source, MessageSeverity.Important)
 
                 Else
                     ErrorManager.LogErrorBackgroundOnly(ex)
@@ -435,7 +435,7 @@ Namespace Lon.Lns
             Catch ex As COMException
                 ' Warning-level COM errors are logged and the open continues as if it succeeded.
                 If (DirectCast(Me.ObjectServer, LnsObjectServer).IsWarningMessage(ex) = True) Then
-                    ErrorManager.LogMessageBackgroundOnly(ex.Message, ex.Source, MessageSeverity.Warning)
+                    ErrorManager.LogMessageBackgroundOnly(ex.Message, ex.Source, MessageSeverity.Important)
 
                 Else
                     ErrorManager.LogErrorBackgroundOnly(ex)
@@ -504,6 +504,9 @@ Namespace Lon.Lns
 
             Return True
         End Function
+
+        ' Folder of the LonWorks path where LNS imports and exports files.
+        Private Const DefaultImportDirectory As String = "Import"
 
         ' Work-around as LNS does not have any feature to get the Lns import/export working directory.
         Public Shared Function GetLNSImportDirectory() As String
@@ -708,7 +711,7 @@ Namespace Lon.Lns
                 Catch comEx As COMException
                     ' A warning-level COM error counts as a successful commit.
                     If (DirectCast(Me.ObjectServer, LnsObjectServer).IsWarningMessage(comEx) = True) Then
-                        ErrorManager.LogMessageBackgroundOnly(comEx.Message, comEx.Source, MessageSeverity.Warning)
+                        ErrorManager.LogMessageBackgroundOnly(comEx.Message, comEx.Source, MessageSeverity.Important)
 
                     Else
                         ErrorManager.LogErrorBackgroundOnly(comEx)

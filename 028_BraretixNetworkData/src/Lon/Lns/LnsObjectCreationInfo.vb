@@ -485,7 +485,7 @@ Namespace Lon.Lns
         End Sub
 
 
-        Public Sub AddNewObjectMethod(ByVal name As String, ByVal arguments() As Object)
+        Public Sub AddNewObjectMethod(ByVal name As String, ByVal ParamArray arguments() As Object)
             Me.AddNewObjectMember(New ObjectProperty(name, arguments, System.Reflection.BindingFlags.InvokeMethod))
         End Sub
 

@@ -29,12 +29,18 @@ Namespace Lon.Lns
             End Try
         End Sub
 
+        Private Delegate Sub ProcessMonitorPointUpdateCallback(ByVal key As String, ByVal rawValue() As Byte, ByVal messageCode As Integer)
+        Private Delegate Sub ProcessNetworkVariableUpdateCallback(ByVal key As String, ByVal rawValue() As Byte)
+
+        ' The LNS object server library, in the bin folder of the LonWorks path when LNS is installed.
+        Private Const LnsObjectServerFileName As String = "lcaobjsv.dll"
+
         Private Sub ProcessMonitorPointUpdate(ByVal key As String, ByVal rawValue() As Byte, ByVal messageCode As Integer)
             If Me.Synchronizer IsNot Nothing AndAlso Me.Synchronizer.InvokeRequired Then
                 Try
                     ' Re-enters this method on the synchronizer's thread. If the synchronizer has
                     ' been disposed, the update is dropped silently.
-                    Me.Synchronizer.Invoke(New ProcessMonitorPointUpdateCallback(AddressOf ProcessMonitorPointUpdate), key, rawValue, messageCode)
+                    Me.Synchronizer.Invoke(New ProcessMonitorPointUpdateCallback(AddressOf ProcessMonitorPointUpdate), New Object() {key, rawValue, messageCode})
                 Catch ex As ObjectDisposedException
 
                 End Try
@@ -70,12 +76,12 @@ Namespace Lon.Lns
                 Try
                     ' Same marshalling as for message tags. Updates are dropped silently once the
                     ' synchronizer is disposed.
-                    Me.Synchronizer.Invoke(New ProcessNetworkVariableUpdateCallback(AddressOf ProcessNetworkVariableUpdate), key, rawValue)
+                    Me.Synchronizer.Invoke(New ProcessNetworkVariableUpdateCallback(AddressOf ProcessNetworkVariableUpdate), New Object() {key, rawValue})
                 Catch ex As ObjectDisposedException
 
                 End Try
             ElseIf MonitoredObjects.ContainsKey(key) Then
-                Dim nv As INetworkVariable = CType(MonitoredObjects(key), INetworkVariable)
+                Dim nv As NetworkVariable = CType(MonitoredObjects(key), NetworkVariable)
                 ' ValueChanged is raised only when the raw value holder reports a change, and only
                 ' after the new value is saved.
                 nv.RootFieldNode.InternalSetRawValue(rawValue, False, False)
@@ -232,7 +238,7 @@ Namespace Lon.Lns
                 ' Applied at once only in RemoteFull mode. Otherwise the value is stored, and
                 ' InternalOpen applies it after Open when the mode is RemoteFull.
                 If Me.CommunicationMode = Lns.CommunicationMode.RemoteFull AndAlso m_RemoteInterface IsNot Nothing Then
-                    m_LnsObjectServer.ActiveRemoteNI = m_RemoteInterface.LnsInteropNetworkInterface
+                    m_LnsObjectServer.ActiveRemoteNI = m_RemoteInterface.LnsInteropResourceServerItem
                 End If
             End Set
         End Property
@@ -359,7 +365,7 @@ Namespace Lon.Lns
                 If Me.CommunicationMode = CommunicationMode.RemoteFull AndAlso m_RemoteInterface IsNot Nothing Then
                     ' The remote interface stored while the server was closed takes effect here,
                     ' after Open.
-                    m_LnsObjectServer.ActiveRemoteNI = m_RemoteInterface.LnsInteropNetworkInterface
+                    m_LnsObjectServer.ActiveRemoteNI = m_RemoteInterface.LnsInteropResourceServerItem
                 End If
             Catch ex As Exception
                 ErrorManager.LogErrorBackgroundOnly(ex)

@@ -7,14 +7,14 @@ Namespace Lon.Unbound
     ''' </summary>
     Public Class UnboundConfigurationProperty
 
+        Inherits ConfigurationProperty
+
         ' Fields the members below read and write.
         Private m_Elements As List(Of ConfigurationPropertyElement)
         Private m_Flags As ConfigurationPropertyFlags
         Private m_Name As String
         Private m_TypeIndex As Integer
         Private m_TypeScope As FileScope
-
-        Inherits ConfigurationProperty
 #Region "Fields"
 
 #Region " Format "

@@ -23,10 +23,13 @@ Namespace Lon.Lns.Plugin
         End Sub
 
         Public Property Owner As RootEntity
+        <SupportedRegistryKey("Name")>
         Public Property Name As String
+        <SupportedRegistryKey("Manufacturer")>
         Public Property ManufacturerName As String
         Public Property ManufacturerId As String
         Public Property ActiveXName As String
+        <SupportedRegistryKey("Version")>
         Public Property Version As String
         Public Property Scope As PluginScope
         Public ReadOnly Property Commands As CommandInfoCollection
