@@ -132,6 +132,13 @@ Public Class PropertyWithUnits(Of T)
         MyBase.SetValue(value)
     End Sub
 
+    ''' <summary>
+    ''' Stores a value already in base units, without conversion or notification.
+    ''' </summary>
+    Public Sub FastSetBaseValue(ByVal value As Object)
+        MyBase.FastSetValue(value)
+    End Sub
+
     Public Overrides Sub FastSetValue(ByVal value As Object)
         ' Must match SetValue, so both paths store base units.
         value = Me.ConvertValue(value, False)
@@ -181,7 +188,7 @@ Public Class PropertyWithUnits(Of T)
             Dim oldValue As T = Value
 
             m_CurrentUnits = m_BaseUnits
-            NotifyValueChanged(Me, New Braretix.Shared.Properties.PropertyValueChangedEventArgs(Me, oldValue, Value))
+            OnValueChanged(New Braretix.Shared.Properties.PropertyValueChangedEventArgs(Me, oldValue, Value))
         Else
             If m_CurrentUnits IsNot Nothing AndAlso BaseUnits IsNot Nothing AndAlso units.Group Is m_BaseUnits.Group Then
                 ' Assigning Units to itself re-raises the value-changed event without changing

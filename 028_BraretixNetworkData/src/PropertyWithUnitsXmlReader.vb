@@ -37,7 +37,7 @@ Public Class PropertyWithUnitsXmlReader
     ''' call the value would only be set in memory.
     ''' </summary>
     Protected Overrides Sub SetStringValueFromXml(value As String)
-        Me.ObjectToRead.FastSetBaseValue(value)
+        CObj(Me.ObjectToRead).FastSetBaseValue(value)
         MyBase.ObjectToRead.Save()
     End Sub
 #End Region

@@ -512,7 +512,7 @@ Namespace Lon.Lns
         Public Shared Function GetLNSImportDirectory() As String
             Dim lonPath As String = LonWorksUtils.GetLonWorksPath()
             ' The lonworks path is something like C:\Program Files\Echelon\LonWorks
-            lonPath = Path.Combine(lonPath, DefaultImportDirectory)
+            lonPath = IO.Path.Combine(lonPath, DefaultImportDirectory)
             If (String.IsNullOrEmpty(lonPath)) Then
 
                 lonPath = DefaultImportDirectory

@@ -509,8 +509,8 @@ Namespace Lon.Lns
             If String.IsNullOrEmpty(tempPath) Then
                 Return False
             End If
-            tempPath = Path.Combine(tempPath, "bin")
-            tempPath = Path.Combine(tempPath, LnsObjectServerFileName)
+            tempPath = IO.Path.Combine(tempPath, "bin")
+            tempPath = IO.Path.Combine(tempPath, LnsObjectServerFileName)
             Return File.Exists(tempPath)
         End Function
 
