@@ -182,8 +182,24 @@ Namespace Echelon.LNS.Interop
         Public Property LonMarkMemberIndex As Integer = -1
         ''' <summary>0 not changeable, 1 changeable, 2 changeable with SI data.</summary>
         Public Property ChangeableTypeSupport As Integer
-        Public Property DsFormatType As String = String.Empty
-        Public Property DsIsDefaultFormat As Boolean = True
+        ''' <summary>The format of the type, which an empty DsFormatType goes back to.</summary>
+        Friend DefaultFormat As String = String.Empty
+        Private m_Format As String
+
+        Public Property DsFormatType As String
+            Get
+                Return If(m_Format, DefaultFormat)
+            End Get
+            Set(value As String)
+                m_Format = If(String.IsNullOrEmpty(value) OrElse value = DefaultFormat, Nothing, value)
+            End Set
+        End Property
+
+        Public ReadOnly Property DsIsDefaultFormat As Boolean
+            Get
+                Return m_Format Is Nothing
+            End Get
+        End Property
         Public Property DsPause As Boolean
         Public ReadOnly Property ConfigProperties As New LcaConfigProperties
         Public ReadOnly Property NVHubs As New LcaNetworkVariables

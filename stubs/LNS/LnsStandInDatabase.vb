@@ -124,7 +124,7 @@ Namespace Echelon.LNS.Interop
                 .Length = length,
                 .MaxLength = length,
                 .ChangeableTypeSupport = Number(element, "changeable"),
-                .DsFormatType = Text(element, "format"),
+                .DefaultFormat = Text(element, "format"),
                 .LonMarkObjectNumber = objectNumber,
                 .LonMarkMemberIndex = memberIndex,
                 .Value = value}
