@@ -15,7 +15,7 @@ Public Class BacnetDatabaseFilesCollectionLoader
     End Property
 
     Private m_Enabled As Boolean = True
-    Public Property Enabled As Boolean
+    Public Property Enabled As Boolean Implements INetworkObjectCollectionLoader.Enabled
         Get
             Return m_Enabled
         End Get

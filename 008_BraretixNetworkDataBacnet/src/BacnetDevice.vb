@@ -1000,7 +1000,7 @@ Partial Public Class BacnetDevice
 	''' <summary>
 	''' Reads the local date and time of the device.
 	''' </summary>
-	Public Overrides Function GetDateTime() As DateTime
+	Public Overrides Function GetDateTime() As Date
 
 		Dim dateValue As DateInfo
 		Dim values As Dictionary(Of PropertyIdentifier, Object)
@@ -1012,7 +1012,7 @@ Partial Public Class BacnetDevice
 		timeValue = DirectCast(values(PropertyIdentifier.LocalTime), TimeInfo)
 
 		' Only hour, minute and second are used from the device time.
-		Return New DateTime(dateValue.Year, dateValue.Month, dateValue.Day, timeValue.Hour, timeValue.Minute, timeValue.Second)
+		Return New Date(dateValue.Year, dateValue.Month, dateValue.Day, timeValue.Hour, timeValue.Minute, timeValue.Second)
 
 	End Function
 
@@ -1142,7 +1142,7 @@ Partial Public Class BacnetDevice
 		Dim result As ReadPropertyMultipleResult
 		Dim specification As ReadPropertyMultipleSpecification
 		Dim maxDuration As TimeSpan
-		Dim startTime As DateTime = DateTime.Now
+		Dim startTime As Date = Date.Now
 
 		' timeOut is in milliseconds but only whole seconds are kept, e.g. 2500 gives 2 s.
 		' startTime was taken before the write, so the write itself counts against the budget.
@@ -1168,7 +1168,7 @@ Partial Public Class BacnetDevice
 		currentChange = CType(-1, ProgramRequest)
 		currentState = CType(-1, ProgramState)
 
-		Do While DateTime.Now.Subtract(startTime) < maxDuration
+		Do While Date.Now.Subtract(startTime) < maxDuration
 
 			transaction.Execute()
 			result = DirectCast(transaction.ResponseObject, BcpProtocol.FieldBus.ReadPropertyMultipleSuccessResponse).ReadResult

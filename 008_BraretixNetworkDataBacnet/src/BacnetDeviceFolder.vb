@@ -82,12 +82,12 @@ Public Class BacnetDeviceFolder
 
         ' Attribute names are the descriptions of NetworkTreeBuildOptions members. A missing
         ' attribute yields an empty handle or name.
-        attributeName = EnumTools.GetEnumMemberDescription(GetType(BcpProtocol.Database.NetworkTreeBuildOptions), BcpProtocol.Database.NetworkTreeBuildOptions.Handle)
+        attributeName = EnumTools.GetEnumMemberDescription(GetType(NetworkTreeBuildOptions), NetworkTreeBuildOptions.Handle)
         ' Assigned before the loaders below, which capture the handle. An empty handle drops the
         ' parent condition from their search.
         _Handle = XmlTools.GetAttributeValue(attributeName, xmlNode, String.Empty)
 
-        attributeName = EnumTools.GetEnumMemberDescription(GetType(BcpProtocol.Database.NetworkTreeBuildOptions), BcpProtocol.Database.NetworkTreeBuildOptions.Name)
+        attributeName = EnumTools.GetEnumMemberDescription(GetType(NetworkTreeBuildOptions), NetworkTreeBuildOptions.Name)
         _Name = XmlTools.GetAttributeValue(attributeName, xmlNode, String.Empty)
 
         'Device folders

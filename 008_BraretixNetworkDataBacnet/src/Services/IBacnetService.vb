@@ -5,7 +5,7 @@ Namespace Services
 ''' </summary>
 Public Interface IBacnetService
 
-    Inherits Network.Data.Services.IService
+    Inherits Braretix.Network.Data.Services.IService
 
     ReadOnly Property State As DeviceStatus
 

@@ -3,7 +3,7 @@ Imports Braretix.Network.Data
 Namespace Services
 Public Interface IDatabaseBacnetService
 
-    Inherits Network.Data.Services.IService
+    Inherits Braretix.Network.Data.Services.IService
 
     ''' <summary>
     ''' This is settable at run time, so the source of ReadObjectProperty results can change between

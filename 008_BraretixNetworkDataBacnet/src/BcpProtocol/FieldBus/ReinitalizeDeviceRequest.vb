@@ -2,7 +2,7 @@ Imports Braretix.Network.Data.BcpProtocol.v3
 
 Namespace BcpProtocol.FieldBus
 <FieldBusService(20)> _
-<PduType(PduType.ConfirmedRequest)> _
+<PduType(Braretix.Network.Data.BcpProtocol.v3.FieldBus.PduType.ConfirmedRequest)> _
 Public Class ReinitalizeDeviceRequest
     Inherits FieldBusConfirmedRequest
     <BcpMember(100)> _

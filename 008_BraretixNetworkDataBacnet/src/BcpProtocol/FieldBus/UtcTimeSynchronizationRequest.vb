@@ -5,7 +5,7 @@ Namespace BcpProtocol.FieldBus
 ''' Service 9 declares no SuccessObjectType, unlike WhoIs and WhoHas; its members start at 1.
 ''' </summary>
 <FieldBusService(9)> _
-<PduType(PduType.UnconfirmedRequest)> _
+<PduType(Braretix.Network.Data.BcpProtocol.v3.FieldBus.PduType.UnconfirmedRequest)> _
 Public Class UtcTimeSynchronizationRequest
     Inherits FieldBusUnconfirmedRequest
 

@@ -8,7 +8,7 @@ Namespace BcpProtocol.FieldBus
 ''' </summary>
 <SuccessObjectType(GetType(DatabaseSuccessResponse))> _
 <FieldBusService(7)> _
-<PduType(PduType.UnconfirmedRequest)> _
+<PduType(Braretix.Network.Data.BcpProtocol.v3.FieldBus.PduType.UnconfirmedRequest)> _
 Public Class WhoHasRequest
     Inherits FieldBusUnconfirmedRequest
     ''' <summary>

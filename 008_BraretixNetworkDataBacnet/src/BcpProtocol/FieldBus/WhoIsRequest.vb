@@ -4,7 +4,7 @@ Imports Braretix.Network.Data.BcpProtocol.v3.Database
 Namespace BcpProtocol.FieldBus
 <SuccessObjectType(GetType(DatabaseSuccessResponse))> _
 <FieldBusService(8)> _
-<PduType(PduType.UnconfirmedRequest)> _
+<PduType(Braretix.Network.Data.BcpProtocol.v3.FieldBus.PduType.UnconfirmedRequest)> _
 Public Class WhoIsRequest
     Inherits FieldBusUnconfirmedRequest
     ''' <summary>

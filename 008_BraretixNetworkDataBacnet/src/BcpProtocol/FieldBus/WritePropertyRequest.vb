@@ -1,7 +1,7 @@
 Imports Braretix.Network.Data.BcpProtocol.v3
 
 Namespace BcpProtocol.FieldBus
-<PduType(PduType.ConfirmedRequest)> _
+<PduType(Braretix.Network.Data.BcpProtocol.v3.FieldBus.PduType.ConfirmedRequest)> _
 <FieldBusService(15)> _
 Public Class WritePropertyRequest
     Inherits FieldBusConfirmedRequest
