@@ -3,6 +3,6 @@
 ''' </summary>
 Public Enum AlarmManagerDetailLevel
     AlarmListOnly = 0
-    Minimum = 1
+    Basic = 1
     Exhaustive = 2
 End Enum

@@ -43,9 +43,9 @@ Public MustInherit Class AsynchronousOperationManager
             Me.m_ResponsesToProcess.Clear()
             If Me.m_DurationTimer IsNot Nothing Then
                 AddHandler Me.m_DurationTimer.Elapsed, AddressOf OnTimerElapsed
-                ' Elapsed is marshalled through the server's EventSynchronizer, so a timeout runs
+                ' Elapsed is marshalled through the server's Synchronizer, so a timeout runs
                 ' Stop there.
-                Me.m_DurationTimer.SynchronizingObject = Me.m_Server.EventSynchronizer
+                Me.m_DurationTimer.SynchronizingObject = Me.m_Server.Synchronizer
                 Me.m_DurationTimer.Start()
 
             End If

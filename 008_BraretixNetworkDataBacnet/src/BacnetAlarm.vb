@@ -22,9 +22,9 @@ Public MustInherit Class BacnetAlarm
     ''' </summary>
     Private m_Priority As Integer = Integer.MaxValue
     Private m_NotificationClass As UInt32 = UInt32.MaxValue
-    Private m_FromStateEventDate As DateTime
+    Private m_FromStateEventDate As Date
     Private m_EventTimeStamps As Dictionary(Of EventTransitionBits, TimeStamp)
-    Private m_ToStateEventDate As DateTime
+    Private m_ToStateEventDate As Date
     Private m_TimeDelay As UInt32 = UInt32.MaxValue
 
     Private m_AckedTransitions As BitString(Of EventTransitionBits)
@@ -123,14 +123,14 @@ Public MustInherit Class BacnetAlarm
         Get
             ' False until EventTimeStamps has been read and ToState is one of the states
             ' handled in SetEventTimeStamps.
-            Return FromStateEventDate <> DateTime.MinValue
+            Return FromStateEventDate <> Date.MinValue
         End Get
     End Property
 
     ''' <summary>
     ''' The date the alarm transited to the current tostate or DateTime.MinValue.
     ''' </summary>
-    Public ReadOnly Property FromStateEventDate As DateTime
+    Public ReadOnly Property FromStateEventDate As Date
         Get
             Return m_FromStateEventDate
         End Get
@@ -139,7 +139,7 @@ Public MustInherit Class BacnetAlarm
     ''' <summary>
     ''' The date the alarm transited to the current tostate.
     ''' </summary>
-    Public ReadOnly Property ToStateEventDate As DateTime
+    Public ReadOnly Property ToStateEventDate As Date
         Get
             Return m_ToStateEventDate
         End Get
@@ -387,7 +387,7 @@ Public MustInherit Class BacnetAlarm
 
         acknowledgementService.ServiceParameters.EventStateAcknowledged = state
         ' The acknowledgement time is the local system time.
-        acknowledgementService.ServiceParameters.TimeOfAcknowledgment = TimeStamp.FromSystemDate(DateTime.Now)
+        acknowledgementService.ServiceParameters.TimeOfAcknowledgment = TimeStamp.FromSystemDate(Date.Now)
 
         acknowledgementService.ServiceParameters.AcknowledgmentSource = source
         acknowledgementService.ServiceParameters.AcknowledgingProcessIdentifier = 255

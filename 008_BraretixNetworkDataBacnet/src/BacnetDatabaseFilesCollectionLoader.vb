@@ -55,7 +55,7 @@ Public Class BacnetDatabaseFilesCollectionLoader
         Catch ex As DatabaseTransactionException
             ' ErrorOnFileRead is treated as an empty listing; every other database error is
             ' rethrown.
-            If ex.ErrorCode <> DatabaseResponseCode.ErrorOnFileRead Then
+            If ex.ErrorCode <> DatabaseResponseCode.FileError Then
                 Throw
             End If
         End Try

@@ -128,7 +128,7 @@ Partial Public Class BacnetDevice
 
 	Private ReadOnly Property SoftwareVersion As Version Implements IDeviceInformationService.SoftwareVersion
 		Get
-			If Me.State = Braretix.Network.Data.DeviceStatus.Operational Then
+			If Me.State = DeviceStatus.Operational Then
 
 				'Change to refresh the application software version manually because certain object server (BVT) doesn't support the subscription 
 				'to the value change.
@@ -422,7 +422,7 @@ Partial Public Class BacnetDevice
 		' above StateNotReadYet (-2), so leaving StateError (-3) never raises one. The event
 		' is raised while m_StateLock is still held; when marshalled through Invoke it also
 		' blocks until the handlers return.
-		If (old <> Me.m_State) AndAlso old > CType(StateNotReadYet, Braretix.Network.Data.DeviceStatus) Then
+		If (old <> Me.m_State) AndAlso old > CType(StateNotReadYet, DeviceStatus) Then
 			Me.OnDeviceStatusChanged(New DeviceStatusChangedEventArgs(Me, old, Me.m_State))
 		End If
 
@@ -582,8 +582,8 @@ Partial Public Class BacnetDevice
 
 		' Handlers are marshalled to the synchronizer's thread; the invoked call re-enters
 		' this method there, where InvokeRequired is false.
-		If Me.ObjectServer.EventSynchronizer IsNot Nothing AndAlso Me.ObjectServer.EventSynchronizer.InvokeRequired Then
-			Me.ObjectServer.EventSynchronizer.Invoke(New DeviceStatusChangedCallback(AddressOf OnDeviceStatusChanged), New Object() {e})
+		If Me.ObjectServer.Synchronizer IsNot Nothing AndAlso Me.ObjectServer.Synchronizer.InvokeRequired Then
+			Me.ObjectServer.Synchronizer.Invoke(New DeviceStatusChangedCallback(AddressOf OnDeviceStatusChanged), New Object() {e})
 		Else
 			RaiseEvent DeviceStatusChanged(Me, e)
 		End If
@@ -594,8 +594,8 @@ Partial Public Class BacnetDevice
 
 	Protected Sub OnModelTypeChanged(e As EventArgs)
 
-		If Me.ObjectServer.EventSynchronizer IsNot Nothing AndAlso Me.ObjectServer.EventSynchronizer.InvokeRequired Then
-			Me.ObjectServer.EventSynchronizer.Invoke(New ModelTypeChangedCallback(AddressOf OnModelTypeChanged), New Object() {e})
+		If Me.ObjectServer.Synchronizer IsNot Nothing AndAlso Me.ObjectServer.Synchronizer.InvokeRequired Then
+			Me.ObjectServer.Synchronizer.Invoke(New ModelTypeChangedCallback(AddressOf OnModelTypeChanged), New Object() {e})
 		Else
 			RaiseEvent ModelTypeChanged(Me, e)
 		End If

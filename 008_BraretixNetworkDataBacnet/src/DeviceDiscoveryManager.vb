@@ -137,8 +137,8 @@ Public Class DeviceDiscoveryManager
     Protected Overridable Sub OnDeviceDiscovered(ByVal e As DeviceDiscoveredEventArgs)
         ' Re-enters this method on the synchronizer's thread through BeginInvoke, without
         ' waiting. There InvokeRequired is false and the event is raised.
-        If Server.EventSynchronizer IsNot Nothing AndAlso Server.EventSynchronizer.InvokeRequired Then
-            Server.EventSynchronizer.BeginInvoke(New DeviceDiscoveredCallback(AddressOf OnDeviceDiscovered), New Object() {e})
+        If Server.Synchronizer IsNot Nothing AndAlso Server.Synchronizer.InvokeRequired Then
+            Server.Synchronizer.BeginInvoke(New DeviceDiscoveredCallback(AddressOf OnDeviceDiscovered), New Object() {e})
             Return
         End If
 

@@ -202,8 +202,8 @@ Public Class ObjectDiscoveryManager
     Protected Overridable Sub OnDeviceDiscovered(e As DeviceDiscoveredEventArgs)
         ' BeginInvoke queues the call on the synchronizer's thread without waiting. On that
         ' thread InvokeRequired is false, so the event is raised directly.
-        If Server.EventSynchronizer IsNot Nothing AndAlso Server.EventSynchronizer.InvokeRequired Then
-            Server.EventSynchronizer.BeginInvoke(New DeviceDiscoveredCallback(AddressOf OnDeviceDiscovered), New Object() {e})
+        If Server.Synchronizer IsNot Nothing AndAlso Server.Synchronizer.InvokeRequired Then
+            Server.Synchronizer.BeginInvoke(New DeviceDiscoveredCallback(AddressOf OnDeviceDiscovered), New Object() {e})
         Else
             RaiseEvent DeviceDiscovered(Me, e)
         End If
