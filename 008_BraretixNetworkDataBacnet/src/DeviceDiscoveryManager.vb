@@ -25,7 +25,7 @@ Public Class DeviceDiscoveryManager
         MyBase.New(server, timeOut)
 
         m_RegistrationRequest.NetworkHandle = networkHandle
-        m_RegistrationRequest.ListenType = MessageListeners.DeviceDiscovery
+        m_RegistrationRequest.ListenType = BcpProtocol.Database.DatabaseListenType.IAm
         m_RegistrationRequest.TimeOut = timeOut
 
         m_WhoIsRequest.DeviceLowInstance = lowInstance
@@ -45,7 +45,7 @@ Public Class DeviceDiscoveryManager
 
     Protected Overrides Sub InternalStop()
         Dim unregRequest As New UnregisterListenerRequest()
-        unregRequest.ListenType = MessageListeners.DeviceDiscovery
+        unregRequest.ListenType = BcpProtocol.Database.DatabaseListenType.IAm
         ' Unregisters with the same handle and listen type that were registered.
         unregRequest.NetworkHandle = m_RegistrationRequest.NetworkHandle
 

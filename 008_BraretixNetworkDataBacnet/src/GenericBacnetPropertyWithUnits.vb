@@ -30,7 +30,7 @@ Public Class GenericBacnetPropertyWithUnits(Of T)
             ' Value goes through the overridden GetValue, so the number is formatted in
             ' display units.
             If Me.Units IsNot Nothing Then
-                Return Me.Units.FormatValue(CDbl(Me.Value))
+                Return Me.Units.FormatValue(CDbl(CObj(Me.Value)))
             Else
                 Return Me.GetValue.ToString
             End If
@@ -190,7 +190,7 @@ Public Class GenericBacnetPropertyWithUnits(Of T)
         If (Not Me.FreezeUnits) AndAlso (Me.Units IsNot Nothing) Then
             Dim uGroup As UnitGroup = Me.Units.Group
 
-            If (newSystem = MeasurementSystem.SI) AndAlso (uGroup.BaseSiUnit IsNot Nothing) Then
+            If (newSystem = MeasurementSystem.Metric) AndAlso (uGroup.BaseSiUnit IsNot Nothing) Then
                 If Me.Units.MeasurementSystem <> newSystem Then
                     Me.Units = uGroup.BaseSiUnit
                 End If
@@ -221,7 +221,7 @@ Public Class GenericBacnetPropertyWithUnits(Of T)
             Me.m_CurrentUnits = Me.BaseUnits
 
             '' Raise the ValueChanged
-            Me.NotifyValueChanged(Me, New PropertyValueChangedEventArgs(Me, oldValue, Me.Value))
+            Me.NotifyPropertyValueChanged(Me, New PropertyValueChangedEventArgs(Me, oldValue, Me.Value))
         ElseIf (Me.m_CurrentUnits IsNot Nothing) AndAlso (Me.BaseUnits IsNot Nothing) AndAlso (units.Group Is Me.m_BaseUnits.Group) Then
             '' Trigger the setter to convert to the current display units
             Me.Units = Me.Units

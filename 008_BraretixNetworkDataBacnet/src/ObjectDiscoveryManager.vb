@@ -36,7 +36,7 @@ Public Class ObjectDiscoveryManager
         MyBase.New(server, timeOut)
 
         m_RegistrationRequest.NetworkHandle = networkHandle
-        m_RegistrationRequest.ListenType = FieldbusServiceType.WhoHas
+        m_RegistrationRequest.ListenType = BcpProtocol.Database.DatabaseListenType.IHave
         m_RegistrationRequest.TimeOut = timeOut
 
         m_WhoHasRequest.DeviceLowInstance = lowInstance
@@ -55,7 +55,7 @@ Public Class ObjectDiscoveryManager
         MyBase.New(server, timeOut)
 
         m_RegistrationRequest.NetworkHandle = networkHandle
-        m_RegistrationRequest.ListenType = FieldbusServiceType.WhoHas
+        m_RegistrationRequest.ListenType = BcpProtocol.Database.DatabaseListenType.IHave
         m_RegistrationRequest.TimeOut = timeOut
 
         m_WhoHasRequest.DeviceLowInstance = lowInstance
@@ -84,7 +84,7 @@ Public Class ObjectDiscoveryManager
     Protected Overrides Sub InternalStop()
         Dim reg As New UnregisterListenerRequest()
 
-        reg.ListenType = FieldbusServiceType.WhoHas
+        reg.ListenType = BcpProtocol.Database.DatabaseListenType.IHave
         reg.NetworkHandle = m_RegistrationRequest.NetworkHandle
 
         Dim unregTrans As BcpTransaction = Server.CommunicationManager.CreateTransaction(reg)

@@ -32,6 +32,13 @@ Public MustInherit Class StandardBacnetObject
     <PropertyIdentifier(PropertyIdentifier.ObjectName), AsnTagNumber(77), ReadOnce()> _
     Private ObjectName As GenericBacnetProperty(Of String)
 
+    ''' <summary>
+    ''' Object_Identifier. Holds the identifier given at construction; changing it (a new device
+    ''' instance) changes the identifier the object is read and written under.
+    ''' </summary>
+    <PropertyIdentifier(PropertyIdentifier.ObjectIdentifier), AsnTagNumber(75), ReadOnce()> _
+    Private m_ObjectIdentifierProperty As GenericBacnetProperty(Of ObjectIdentifier)
+
 #End Region
 
 #Region "Constructors"
@@ -40,21 +47,24 @@ Public MustInherit Class StandardBacnetObject
         MyBase.New()
         m_Owner = owner
         m_ObjectIdentifier = identifier
+        m_ObjectIdentifierProperty.FastSetValue(identifier)
     End Sub
 
     Protected Sub New(ByVal info As SerializationInfo, ByVal context As StreamingContext)
         MyBase.New(info, context)
         m_ObjectIdentifier = CType(info.GetValue("ObjectIdentifier", GetType(ObjectIdentifier)), ObjectIdentifier)
+        m_ObjectIdentifierProperty.FastSetValue(m_ObjectIdentifier)
     End Sub
 
     Protected Overrides Sub GetObjectData(ByVal info As SerializationInfo, ByVal context As StreamingContext)
         MyBase.GetObjectData(info, context)
-        info.AddValue("ObjectIdentifier", m_ObjectIdentifier)
+        info.AddValue("ObjectIdentifier", Me.ObjectIdentifier)
     End Sub
 
     Protected Overrides Sub InitializeProperties()
         MyBase.InitializeProperties()
         ObjectName = New GenericBacnetProperty(Of String)(Me, "ObjectName")
+        m_ObjectIdentifierProperty = New GenericBacnetProperty(Of ObjectIdentifier)(Me, "m_ObjectIdentifierProperty")
     End Sub
 
 #End Region
@@ -68,24 +78,39 @@ Public MustInherit Class StandardBacnetObject
     End Property
 
     ''' <summary>
+    ''' The device that holds this object; its services read and write the object.
+    ''' </summary>
+    Public ReadOnly Property Device As IDevice
+        Get
+            Return m_Owner
+        End Get
+    End Property
+
+    ''' <summary>
     ''' The owner device's path and the object identifier, which is unique in the device.
     ''' </summary>
     Public ReadOnly Property Path As String Implements INetworkObject.Path
         Get
-            If m_Owner Is Nothing Then Return m_ObjectIdentifier.ToString()
-            Return m_Owner.Path & DataObjectServer.ObjectPathSeparator & m_ObjectIdentifier.ToString()
+            If m_Owner Is Nothing Then Return Me.ObjectIdentifier.ToString()
+            Return m_Owner.Path & DataObjectServer.ObjectPathSeparator & Me.ObjectIdentifier.ToString()
         End Get
     End Property
 
     Public ReadOnly Property ObjectIdentifier As ObjectIdentifier
         Get
-            Return m_ObjectIdentifier
+            Return m_ObjectIdentifierProperty.Value
+        End Get
+    End Property
+
+    Public ReadOnly Property ObjectIdentifierProperty As GenericBacnetProperty(Of ObjectIdentifier)
+        Get
+            Return m_ObjectIdentifierProperty
         End Get
     End Property
 
     Public ReadOnly Property ObjectType As ObjectType
         Get
-            Return m_ObjectIdentifier.ObjectType
+            Return Me.ObjectIdentifier.ObjectType
         End Get
     End Property
 
@@ -128,7 +153,7 @@ Public MustInherit Class StandardBacnetObject
         Dim service As IBacnetService = TryCast(m_Owner, IBacnetService)
         If service Is Nothing Then Exit Sub
 
-        prop.FastSetValue(service.ReadObjectProperty(m_ObjectIdentifier, prop.PropertyIdentifier, prop.ValueType, -1, prop.NetworkTimeOut))
+        prop.FastSetValue(service.ReadObjectProperty(Me.ObjectIdentifier, prop.PropertyIdentifier, prop.ValueType, -1, prop.NetworkTimeOut))
     End Sub
 
     ''' <summary>
@@ -138,8 +163,15 @@ Public MustInherit Class StandardBacnetObject
         Dim service As IBacnetService = TryCast(m_Owner, IBacnetService)
         If service Is Nothing Then Exit Sub
 
-        service.WriteObjectProperty(m_ObjectIdentifier, prop.PropertyIdentifier, prop.Value, -1, -1, prop.NetworkTimeOut)
+        service.WriteObjectProperty(Me.ObjectIdentifier, prop.PropertyIdentifier, prop.Value, -1, -1, prop.NetworkTimeOut)
     End Sub
+
+    ''' <summary>
+    ''' Reads several of the object's properties from the owner device at once, keyed by property.
+    ''' </summary>
+    Public Function ReadMultipleObjectProperties(ByVal properties As PropertyIdentifier()) As Dictionary(Of PropertyIdentifier, Object)
+        Return DirectCast(m_Owner, IBacnetService).ReadObjectProperties(Me.ObjectIdentifier, properties)
+    End Function
 
 #End Region
 
@@ -215,7 +247,7 @@ Public MustInherit Class StandardBacnetObject
     ''' </summary>
     Public Function GetRelativePath(ByVal relativeToObject As INetworkObject) As String Implements INetworkObject.GetRelativePath
         If relativeToObject Is Me Then
-            Return m_ObjectIdentifier.ToString()
+            Return Me.ObjectIdentifier.ToString()
         End If
 
         Return Braretix.Shared.Tools.FileSystem.GetRelativePath(Path, relativeToObject.Path).TrimStart("."c, "\"c, "/"c)
