@@ -93,6 +93,9 @@ Public Class BacnetNetwork
     ''' </summary>
     Public Sub New(owner As BacnetObjectServer, handle As String, nodeInfo As Database.GetNodeInfoSuccessResponse)
         MyBase.New(owner)
+        ' The handle is set before the loaders below, which keep it as their parent filter.
+        _Handle = handle
+        If nodeInfo IsNot Nothing Then _Name = nodeInfo.ObjectName
 
         'init entity collections
         _DeviceFolders = New GenericNetworkObjectCollection(Of DeviceFolder)(Me, "Device Folders", New BacnetHandledObjectCollectionLoader("BacnetDeviceFolder", GetType(BacnetDeviceFolder), _Handle))
@@ -102,6 +105,23 @@ Public Class BacnetNetwork
         _Devices = New GenericNetworkObjectCollection(Of Device)(Me, "Devices", New BacnetHandledObjectCollectionLoader("BacnetDevice", GetType(BacnetDevice), _Handle))
         AddSubObjectCollection(_Devices)
 
+        _DatabaseFiles = New GenericNetworkObjectCollection(Of DatabaseFile)(Me, "Files", New BacnetDatabaseFilesCollectionLoader(_Handle))
+        AddSubObjectCollection(_DatabaseFiles)
+
+    End Sub
+
+    ''' <summary>
+    ''' Builds a network from its "Net" node of the network tree. Attribute names are the
+    ''' descriptions of NetworkTreeBuildOptions members; the local device's network numbers are
+    ''' a comma separated list.
+    ''' </summary>
+    Public Sub New(owner As BacnetObjectServer, xmlNode As System.Xml.XmlNode)
+        Me.New(owner, XmlTools.GetAttributeValue(EnumTools.GetEnumMemberDescription(GetType(NetworkTreeBuildOptions), NetworkTreeBuildOptions.Handle), xmlNode, String.Empty), Nothing)
+        _Name = XmlTools.GetAttributeValue(EnumTools.GetEnumMemberDescription(GetType(NetworkTreeBuildOptions), NetworkTreeBuildOptions.Name), xmlNode, String.Empty)
+        _LocalDeviceId = CInt(XmlTools.GetAttributeValue(EnumTools.GetEnumMemberDescription(GetType(NetworkTreeBuildOptions), NetworkTreeBuildOptions.LocalDeviceId), xmlNode, -1))
+
+        Dim numbers As String = XmlTools.GetAttributeValue(EnumTools.GetEnumMemberDescription(GetType(NetworkTreeBuildOptions), NetworkTreeBuildOptions.LocalDeviceNetworkNumbers), xmlNode, String.Empty)
+        _NetworkNumbers = Array.ConvertAll(numbers.Split(New Char() {","c}, StringSplitOptions.RemoveEmptyEntries), Function(number) CInt(number))
     End Sub
 
     ''' <summary>

@@ -30,6 +30,24 @@ Public Class BacnetObjectServer
     Private m_DatabaseFiles As GenericNetworkObjectCollection(Of DatabaseFile)
 #End Region
 
+#Region "Constructor"
+    ''' <summary>
+    ''' The networks are searched in the server database by type; the files are those of the
+    ''' server's database directory.
+    ''' </summary>
+    Public Sub New()
+        MyBase.New()
+        m_Name = DefaultServerName
+        m_CommunicationManager = New BcpProtocol.BacnetBcpCommunicationManager()
+
+        m_Networks = New GenericNetworkObjectCollection(Of Network)(Me, "Networks", New BacnetHandledObjectCollectionLoader("BacnetNetwork", GetType(BacnetNetwork)))
+        AddSubObjectCollection(m_Networks)
+
+        m_DatabaseFiles = New GenericNetworkObjectCollection(Of DatabaseFile)(Me, "Files", New BacnetDatabaseFilesCollectionLoader(Me.Directory))
+        AddSubObjectCollection(m_DatabaseFiles)
+    End Sub
+#End Region
+
 #Region "Properties"
     Public Overrides Property Name As String
         Get
