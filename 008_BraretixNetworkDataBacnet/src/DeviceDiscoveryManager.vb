@@ -25,7 +25,7 @@ Public Class DeviceDiscoveryManager
         MyBase.New(server, timeOut)
 
         m_RegistrationRequest.NetworkHandle = networkHandle
-        m_RegistrationRequest.ListenType = MessageListeners.DeviceDiscovery
+        m_RegistrationRequest.ListenType = BcpProtocol.Database.DatabaseListenType.IAm
         m_RegistrationRequest.TimeOut = timeOut
 
         m_WhoIsRequest.DeviceLowInstance = lowInstance
@@ -45,7 +45,7 @@ Public Class DeviceDiscoveryManager
 
     Protected Overrides Sub InternalStop()
         Dim unregRequest As New UnregisterListenerRequest()
-        unregRequest.ListenType = MessageListeners.DeviceDiscovery
+        unregRequest.ListenType = BcpProtocol.Database.DatabaseListenType.IAm
         ' Unregisters with the same handle and listen type that were registered.
         unregRequest.NetworkHandle = m_RegistrationRequest.NetworkHandle
 
@@ -137,8 +137,8 @@ Public Class DeviceDiscoveryManager
     Protected Overridable Sub OnDeviceDiscovered(ByVal e As DeviceDiscoveredEventArgs)
         ' Re-enters this method on the synchronizer's thread through BeginInvoke, without
         ' waiting. There InvokeRequired is false and the event is raised.
-        If Server.EventSynchronizer IsNot Nothing AndAlso Server.EventSynchronizer.InvokeRequired Then
-            Server.EventSynchronizer.BeginInvoke(New DeviceDiscoveredCallback(AddressOf OnDeviceDiscovered), New Object() {e})
+        If Server.Synchronizer IsNot Nothing AndAlso Server.Synchronizer.InvokeRequired Then
+            Server.Synchronizer.BeginInvoke(New DeviceDiscoveredCallback(AddressOf OnDeviceDiscovered), New Object() {e})
             Return
         End If
 
