@@ -151,7 +151,7 @@ Public Class DrawingDocument
 #End Region
 
 #Region "INotifyPropertyChanged Implementation"
-    Public Event PropertyChanged As INotifyPropertyChanged.PropertyChangedEventHandler
+    Public Event PropertyChanged As INotifyPropertyChanged.PropertyChangedEventHandler Implements INotifyPropertyChanged.PropertyChanged
 #End Region
 
 #Region "Methods"

@@ -14,4 +14,9 @@ Public Interface INotifyPropertyChanged
     ''' as changed</param>
     Delegate Sub PropertyChangedEventHandler(
         ByVal sender As Object, ByVal e As PropertyChangedEventArgs)
+
+    ''' <summary>
+    ''' Raised when a property of the object has changed
+    ''' </summary>
+    Event PropertyChanged As PropertyChangedEventHandler
 End Interface

@@ -641,7 +641,7 @@ Public Class Project
   ''' <summary>
   ''' Raised when a project's property has changed.
   ''' </summary>
-  Public Event PropertyChanged As INotifyPropertyChanged.PropertyChangedEventHandler
+  Public Event PropertyChanged As INotifyPropertyChanged.PropertyChangedEventHandler Implements INotifyPropertyChanged.PropertyChanged
 
 
   Public Event MeasurementSystemChanged(sender As Object, e As EventArgs)

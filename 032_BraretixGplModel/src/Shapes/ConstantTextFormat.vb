@@ -1,4 +1,4 @@
-Namespace Shapes
+Namespace Shapes.Blocks
 ''' <summary>
 ''' Format that shows the value followed by a fixed text.
 ''' </summary>

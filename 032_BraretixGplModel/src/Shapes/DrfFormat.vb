@@ -3,7 +3,7 @@ Imports Braretix.Network.Data.Lon
 Imports Braretix.Shared
 Imports Braretix.Shared.Runtime
 
-Namespace Shapes
+Namespace Shapes.Blocks
 ''' <summary>
 ''' Format driven by a TypeFormatInfo. Enumerations show the member name and number, structures show
 ''' the bare number, and other types show the number with units.

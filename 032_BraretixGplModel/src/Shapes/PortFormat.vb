@@ -1,4 +1,4 @@
-Namespace Shapes
+Namespace Shapes.Blocks
 ''' <summary>
 ''' Base for port formats: it turns a port value into display text, serializes itself to a string
 ''' and compares by value.

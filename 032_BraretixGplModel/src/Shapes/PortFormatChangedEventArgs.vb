@@ -1,6 +1,6 @@
 Imports Braretix.Network.Data
 
-Namespace Shapes
+Namespace Shapes.Blocks
 ''' <summary>
 ''' Carries the port and its formats before and after a change. The values are fixed at
 ''' construction, and the class does not derive from EventArgs.

@@ -241,7 +241,7 @@ Namespace Shapes
     ''' Unlike a control used in a form, a shape is not added to a control collection when it is added to the document.
     ''' The shape must then be able to provide an ISite from within itself.
     ''' </summary>
-    Private Property site As ComponentModel.ISite Implements IComponent.Site
+    Private Property site As System.ComponentModel.ISite Implements IComponent.Site
       Get
         Return m_Site
       End Get

@@ -16,11 +16,11 @@ Namespace Configuration.Bacnet
 		''' <summary>
 		''' BACnet Object name
 		''' </summary>
-		Public MustOverride ReadOnly Property ObjectName() As Braretix.Shared.Properties.StringProperty
+		Public MustOverride ReadOnly Property ObjectName() As Braretix.Gpl.Model.Configuration.StringProperty
 
-		Public MustOverride ReadOnly Property [ObjectType]() As Braretix.Shared.Properties.ScalarProperty
+		Public MustOverride ReadOnly Property [ObjectType]() As Braretix.Gpl.Model.Configuration.ScalarProperty
 
-		Public MustOverride ReadOnly Property Visible() As Braretix.Shared.Properties.BooleanProperty
+		Public MustOverride ReadOnly Property Visible() As Braretix.Gpl.Model.Configuration.BooleanProperty
 
 		Private ReadOnly Property IBacnetObjectResource_ObjectType() As Braretix.Network.Data.Bacnet.ObjectType Implements IBacnetObjectResource.ObjectType
 			Get
@@ -52,7 +52,7 @@ Namespace Configuration.Bacnet
 
 #Region "Methods"
 
-		Public MustOverride Function GetObjectType() As Braretix.Network.Data.Bacnet.BacnetObjectType
+		Public MustOverride Function GetObjectType() As BacnetObjectType
 
 #End Region
 
@@ -116,7 +116,7 @@ Namespace Configuration.Bacnet
 				If (Me.Index = -1) Then
 					' A resource at index -1 is written as Hidden, so the device exposes no real
 					' object for it.
-					prop.Value = Network.Data.Bacnet.BacnetObjectType.Hidden
+					prop.Value = BacnetObjectType.Hidden
 				Else
 					prop.Value = Me.GetObjectType()
 				End If
@@ -132,11 +132,11 @@ Namespace Configuration.Bacnet
 		Public Overridable Function GetObjectIdentifier() As Braretix.Network.Data.Bacnet.ObjectIdentifier Implements IBacnetObjectResource.GetObjectIdentifier
 			Dim result As Network.Data.Bacnet.ObjectIdentifier
 			Select Case Me.GetObjectType
-				Case Network.Data.Bacnet.BacnetObjectType.Binary
+				Case BacnetObjectType.Binary
 					' BACnet instances are one-based. For example, index 0 maps to instance 1 and
 					' index 4 to instance 5.
 					result = New Network.Data.Bacnet.ObjectIdentifier(Network.Data.Bacnet.ObjectType.BinaryValue, Me.Index + 1)
-				Case Network.Data.Bacnet.BacnetObjectType.MultiState
+				Case BacnetObjectType.MultiState
 					result = New Network.Data.Bacnet.ObjectIdentifier(Network.Data.Bacnet.ObjectType.MultiStateValue, Me.Index + 1)
 				Case Else
 					result = New Network.Data.Bacnet.ObjectIdentifier(Network.Data.Bacnet.ObjectType.AnalogValue, Me.Index + 1)

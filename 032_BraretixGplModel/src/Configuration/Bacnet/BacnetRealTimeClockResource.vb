@@ -13,7 +13,7 @@ Namespace Configuration.Bacnet
     Public Class BacnetRealTimeClockResource
         Inherits Braretix.Gpl.Model.Configuration.Bacnet.BacnetResource
 
-        Public ReadOnly Property TimeZoneName() As Braretix.Shared.Properties.StringProperty
+        Public ReadOnly Property TimeZoneName() As Braretix.Gpl.Model.Configuration.StringProperty
             Get
                 Return CType(Properties("TimeZoneName"), StringProperty)
             End Get
@@ -25,63 +25,63 @@ Namespace Configuration.Bacnet
             End Get
         End Property
 
-        Public ReadOnly Property DstWeekStart() As Braretix.Shared.Properties.EnumerationProperty(Of Braretix.Gpl.Model.Configuration.Common.WeekRankOfMonth)
+        Public ReadOnly Property DstWeekStart() As Braretix.Gpl.Model.Configuration.EnumerationProperty(Of Braretix.Gpl.Model.Configuration.Common.WeekRankOfMonth)
             Get
                 Return CType(Properties("DstWeekStart"), EnumerationProperty(Of Braretix.Gpl.Model.Configuration.Common.WeekRankOfMonth))
             End Get
         End Property
 
-        Public ReadOnly Property DstDayStart() As Braretix.Shared.Properties.EnumerationProperty(Of DayOfWeek)
+        Public ReadOnly Property DstDayStart() As Braretix.Gpl.Model.Configuration.EnumerationProperty(Of DayOfWeek)
             Get
                 Return CType(Properties("DstDayStart"), EnumerationProperty(Of DayOfWeek))
             End Get
         End Property
 
-        Public ReadOnly Property DstMonthStart() As Braretix.Shared.Properties.EnumerationProperty(Of Braretix.Gpl.Model.Configuration.Bacnet.MonthOfYear)
+        Public ReadOnly Property DstMonthStart() As Braretix.Gpl.Model.Configuration.EnumerationProperty(Of Braretix.Gpl.Model.Configuration.Bacnet.MonthOfYear)
             Get
                 Return CType(Properties("DstMonthStart"), EnumerationProperty(Of Braretix.Gpl.Model.Configuration.Bacnet.MonthOfYear))
             End Get
         End Property
 
-        Public ReadOnly Property DstHourStart() As Braretix.Shared.Properties.ScalarProperty
+        Public ReadOnly Property DstHourStart() As Braretix.Gpl.Model.Configuration.ScalarProperty
             Get
-                Return CType(Properties("DstHourStart"), Braretix.Shared.Properties.ScalarProperty)
+                Return CType(Properties("DstHourStart"), Braretix.Gpl.Model.Configuration.ScalarProperty)
             End Get
         End Property
 
-        Public ReadOnly Property DstMinuteStart() As Braretix.Shared.Properties.ScalarProperty
+        Public ReadOnly Property DstMinuteStart() As Braretix.Gpl.Model.Configuration.ScalarProperty
             Get
-                Return CType(Properties("DstMinuteStart"), Braretix.Shared.Properties.ScalarProperty)
+                Return CType(Properties("DstMinuteStart"), Braretix.Gpl.Model.Configuration.ScalarProperty)
             End Get
         End Property
 
-        Public ReadOnly Property DstWeekStop() As Braretix.Shared.Properties.EnumerationProperty(Of Braretix.Gpl.Model.Configuration.Common.WeekRankOfMonth)
+        Public ReadOnly Property DstWeekStop() As Braretix.Gpl.Model.Configuration.EnumerationProperty(Of Braretix.Gpl.Model.Configuration.Common.WeekRankOfMonth)
             Get
                 Return CType(Properties("DstWeekStop"), EnumerationProperty(Of Braretix.Gpl.Model.Configuration.Common.WeekRankOfMonth))
             End Get
         End Property
 
-        Public ReadOnly Property DstDayStop() As Braretix.Shared.Properties.EnumerationProperty(Of DayOfWeek)
+        Public ReadOnly Property DstDayStop() As Braretix.Gpl.Model.Configuration.EnumerationProperty(Of DayOfWeek)
             Get
                 Return CType(Properties("DstDayStop"), EnumerationProperty(Of DayOfWeek))
             End Get
         End Property
 
-        Public ReadOnly Property DstMonthStop() As Braretix.Shared.Properties.EnumerationProperty(Of Braretix.Gpl.Model.Configuration.Bacnet.MonthOfYear)
+        Public ReadOnly Property DstMonthStop() As Braretix.Gpl.Model.Configuration.EnumerationProperty(Of Braretix.Gpl.Model.Configuration.Bacnet.MonthOfYear)
             Get
                 Return CType(Properties("DstMonthStop"), EnumerationProperty(Of Braretix.Gpl.Model.Configuration.Bacnet.MonthOfYear))
             End Get
         End Property
 
-        Public ReadOnly Property DstHourStop() As Braretix.Shared.Properties.ScalarProperty
+        Public ReadOnly Property DstHourStop() As Braretix.Gpl.Model.Configuration.ScalarProperty
             Get
-                Return CType(Properties("DstHourStop"), Braretix.Shared.Properties.ScalarProperty)
+                Return CType(Properties("DstHourStop"), Braretix.Gpl.Model.Configuration.ScalarProperty)
             End Get
         End Property
 
-        Public ReadOnly Property DstMinuteStop() As Braretix.Shared.Properties.ScalarProperty
+        Public ReadOnly Property DstMinuteStop() As Braretix.Gpl.Model.Configuration.ScalarProperty
             Get
-                Return CType(Properties("DstMinuteStop"), Braretix.Shared.Properties.ScalarProperty)
+                Return CType(Properties("DstMinuteStop"), Braretix.Gpl.Model.Configuration.ScalarProperty)
             End Get
         End Property
 
@@ -91,7 +91,7 @@ Namespace Configuration.Bacnet
             End Get
         End Property
 
-        Public ReadOnly Property DstEnabled() As Braretix.Shared.Properties.BooleanProperty
+        Public ReadOnly Property DstEnabled() As Braretix.Gpl.Model.Configuration.BooleanProperty
             Get
                 Return CType(Properties("DstEnabled"), BooleanProperty)
             End Get

@@ -671,7 +671,7 @@ Namespace Shapes.Blocks
         <DCCategory("General_CategoryAttribute")> _
         <DCDescription("Shape_Description_DescriptionAttribute")> _
         <TrackProperty()> _
-        Public Overrides Property Description() As String
+        Public Overrides Property Description() As String Implements IResourceUser.Description
             Get
                 Return MyBase.Description
             End Get
@@ -684,7 +684,7 @@ Namespace Shapes.Blocks
         <DCCategory("General_CategoryAttribute")> _
         <DCDescription("Block_Name_DescriptionAttribute")> _
         <TrackProperty()> _
-        Public Overrides Property Name() As String
+        Public Overrides Property Name() As String Implements IResourceUser.Name
             Get
                 Return MyBase.Name
             End Get

@@ -62,7 +62,7 @@ Namespace Shapes.Blocks
   ''' expected to raise PropertyChanged when they change.
   ''' </summary>
   Public Interface IPort
-    Inherits ComponentModel.INotifyPropertyChanged
+    Inherits INotifyPropertyChanged
 
 #Region "Properties"
 

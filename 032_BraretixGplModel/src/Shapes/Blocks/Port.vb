@@ -46,7 +46,7 @@ Namespace Shapes.Blocks
 
 #Region " Events "
 
-        Public Event PropertyChanged As INotifyPropertyChanged.PropertyChangedEventHandler
+        Public Event PropertyChanged As INotifyPropertyChanged.PropertyChangedEventHandler Implements INotifyPropertyChanged.PropertyChanged
         Private Event Disposed As EventHandler Implements IComponent.Disposed
 
 #End Region

@@ -88,127 +88,127 @@ Namespace Shapes.Blocks.Bacnet
       End Set
     End Property
     <System.ComponentModel.Browsable(False)> _
-    Public ReadOnly Property InputInput() As Global.Braretix.Gpl.Model.InputPort
+    Public ReadOnly Property InputInput() As Global.Braretix.Gpl.Model.Shapes.Blocks.InputPort
       Get
         Return CType(InputPorts("Input"), InputPort)
       End Get
     End Property
     <System.ComponentModel.Browsable(False)> _
-    Public ReadOnly Property SetpointInput() As Global.Braretix.Gpl.Model.InputPort
+    Public ReadOnly Property SetpointInput() As Global.Braretix.Gpl.Model.Shapes.Blocks.InputPort
       Get
         Return CType(InputPorts("Setpoint"), InputPort)
       End Get
     End Property
     <System.ComponentModel.Browsable(False)> _
-    Public ReadOnly Property FeedbackInput() As Global.Braretix.Gpl.Model.InputPort
+    Public ReadOnly Property FeedbackInput() As Global.Braretix.Gpl.Model.Shapes.Blocks.InputPort
       Get
         Return CType(InputPorts("Feedback"), InputPort)
       End Get
     End Property
     <System.ComponentModel.Browsable(False)> _
-    Public ReadOnly Property ProportionalBandInput() As Global.Braretix.Gpl.Model.InputPort
+    Public ReadOnly Property ProportionalBandInput() As Global.Braretix.Gpl.Model.Shapes.Blocks.InputPort
       Get
         Return CType(InputPorts("ProportionalBand"), InputPort)
       End Get
     End Property
     <System.ComponentModel.Browsable(False)> _
-    Public ReadOnly Property IntegralTimeInput() As Global.Braretix.Gpl.Model.InputPort
+    Public ReadOnly Property IntegralTimeInput() As Global.Braretix.Gpl.Model.Shapes.Blocks.InputPort
       Get
         Return CType(InputPorts("IntegralTime"), InputPort)
       End Get
     End Property
     <System.ComponentModel.Browsable(False)> _
-    Public ReadOnly Property DerivativeTimeInput() As Global.Braretix.Gpl.Model.InputPort
+    Public ReadOnly Property DerivativeTimeInput() As Global.Braretix.Gpl.Model.Shapes.Blocks.InputPort
       Get
         Return CType(InputPorts("DerivativeTime"), InputPort)
       End Get
     End Property
     <System.ComponentModel.Browsable(False)> _
-    Public ReadOnly Property DeadbandInput() As Global.Braretix.Gpl.Model.InputPort
+    Public ReadOnly Property DeadbandInput() As Global.Braretix.Gpl.Model.Shapes.Blocks.InputPort
       Get
         Return CType(InputPorts("Deadband"), InputPort)
       End Get
     End Property
     <System.ComponentModel.Browsable(False)> _
-    Public ReadOnly Property BiasInput() As Global.Braretix.Gpl.Model.InputPort
+    Public ReadOnly Property BiasInput() As Global.Braretix.Gpl.Model.Shapes.Blocks.InputPort
       Get
         Return CType(InputPorts("Bias"), InputPort)
       End Get
     End Property
     <System.ComponentModel.Browsable(False)> _
-    Public ReadOnly Property RampTimeInput() As Global.Braretix.Gpl.Model.InputPort
+    Public ReadOnly Property RampTimeInput() As Global.Braretix.Gpl.Model.Shapes.Blocks.InputPort
       Get
         Return CType(InputPorts("RampTime"), InputPort)
       End Get
     End Property
     <System.ComponentModel.Browsable(False)> _
-    Public ReadOnly Property SaturationTimeInput() As Global.Braretix.Gpl.Model.InputPort
+    Public ReadOnly Property SaturationTimeInput() As Global.Braretix.Gpl.Model.Shapes.Blocks.InputPort
       Get
         Return CType(InputPorts("SaturationTime"), InputPort)
       End Get
     End Property
     <System.ComponentModel.Browsable(False)> _
-    Public ReadOnly Property EnabledInput() As Global.Braretix.Gpl.Model.InputPort
+    Public ReadOnly Property EnabledInput() As Global.Braretix.Gpl.Model.Shapes.Blocks.InputPort
       Get
         Return CType(InputPorts("Enabled"), InputPort)
       End Get
     End Property
     <System.ComponentModel.Browsable(False)> _
-    Public ReadOnly Property SaturationTimeHighLimitEnableInput() As Global.Braretix.Gpl.Model.InputPort
+    Public ReadOnly Property SaturationTimeHighLimitEnableInput() As Global.Braretix.Gpl.Model.Shapes.Blocks.InputPort
       Get
         Return CType(InputPorts("SaturationTimeHighLimitEnable"), InputPort)
       End Get
     End Property
     <System.ComponentModel.Browsable(False)> _
-    Public ReadOnly Property SaturationTimeLowLimitEnableInput() As Global.Braretix.Gpl.Model.InputPort
+    Public ReadOnly Property SaturationTimeLowLimitEnableInput() As Global.Braretix.Gpl.Model.Shapes.Blocks.InputPort
       Get
         Return CType(InputPorts("SaturationTimeLowLimitEnable"), InputPort)
       End Get
     End Property
     <System.ComponentModel.Browsable(False)> _
-    Public ReadOnly Property ActionInput() As Global.Braretix.Gpl.Model.InputPort
+    Public ReadOnly Property ActionInput() As Global.Braretix.Gpl.Model.Shapes.Blocks.InputPort
       Get
         Return CType(InputPorts("Action"), InputPort)
       End Get
     End Property
     <System.ComponentModel.Browsable(False)> _
-    Public ReadOnly Property SaturationStatusOutput() As Global.Braretix.Gpl.Model.OutputPort
+    Public ReadOnly Property SaturationStatusOutput() As Global.Braretix.Gpl.Model.Shapes.Blocks.OutputPort
       Get
         Return CType(OutputPorts("SaturationStatus"), OutputPort)
       End Get
     End Property
     <System.ComponentModel.Browsable(False)> _
-    Public ReadOnly Property OutputOutput() As Global.Braretix.Gpl.Model.OutputPort
+    Public ReadOnly Property OutputOutput() As Global.Braretix.Gpl.Model.Shapes.Blocks.OutputPort
       Get
         Return CType(OutputPorts("Output"), OutputPort)
       End Get
     End Property
     <System.ComponentModel.Browsable(False)> _
-    Public ReadOnly Property NumberOutput() As Global.Braretix.Gpl.Model.OutputPort
+    Public ReadOnly Property NumberOutput() As Global.Braretix.Gpl.Model.Shapes.Blocks.OutputPort
       Get
         Return CType(OutputPorts("Number"), OutputPort)
       End Get
     End Property
     <System.ComponentModel.Browsable(False)> _
-    Public ReadOnly Property OutOfServiceOutput() As Global.Braretix.Gpl.Model.OutputPort
+    Public ReadOnly Property OutOfServiceOutput() As Global.Braretix.Gpl.Model.Shapes.Blocks.OutputPort
       Get
         Return CType(OutputPorts("OutOfService"), OutputPort)
       End Get
     End Property
     <System.ComponentModel.Browsable(False)> _
-    Public ReadOnly Property FaultOutput() As Global.Braretix.Gpl.Model.OutputPort
+    Public ReadOnly Property FaultOutput() As Global.Braretix.Gpl.Model.Shapes.Blocks.OutputPort
       Get
         Return CType(OutputPorts("Fault"), OutputPort)
       End Get
     End Property
     <System.ComponentModel.Browsable(False)> _
-    Public ReadOnly Property OverriddenOutput() As Global.Braretix.Gpl.Model.OutputPort
+    Public ReadOnly Property OverriddenOutput() As Global.Braretix.Gpl.Model.Shapes.Blocks.OutputPort
       Get
         Return CType(OutputPorts("Overridden"), OutputPort)
       End Get
     End Property
     <System.ComponentModel.Browsable(False)> _
-    Public ReadOnly Property ReliabilityOutput() As Global.Braretix.Gpl.Model.OutputPort
+    Public ReadOnly Property ReliabilityOutput() As Global.Braretix.Gpl.Model.Shapes.Blocks.OutputPort
       Get
         Return CType(OutputPorts("Reliability"), OutputPort)
       End Get

@@ -79,31 +79,31 @@ Namespace Shapes.Blocks.Bacnet
     ''' These input accessors are Overridable, so a subclass may map them to other ports.
     ''' </summary>
     <System.ComponentModel.Browsable(False)> _
-    Public Overridable ReadOnly Property InitValueInput() As Global.Braretix.Gpl.Model.InputPort
+    Public Overridable ReadOnly Property InitValueInput() As Global.Braretix.Gpl.Model.Shapes.Blocks.InputPort
       Get
         Return CType(InputPorts("InitValue"), InputPort)
       End Get
     End Property
     <System.ComponentModel.Browsable(False)> _
-    Public Overridable ReadOnly Property ResetInput() As Global.Braretix.Gpl.Model.InputPort
+    Public Overridable ReadOnly Property ResetInput() As Global.Braretix.Gpl.Model.Shapes.Blocks.InputPort
       Get
         Return CType(InputPorts("Reset"), InputPort)
       End Get
     End Property
     <System.ComponentModel.Browsable(False)> _
-    Public Overridable ReadOnly Property InputInput() As Global.Braretix.Gpl.Model.InputPort
+    Public Overridable ReadOnly Property InputInput() As Global.Braretix.Gpl.Model.Shapes.Blocks.InputPort
       Get
         Return CType(InputPorts("Input"), InputPort)
       End Get
     End Property
     <System.ComponentModel.Browsable(False)> _
-    Public ReadOnly Property OutputOutput() As Global.Braretix.Gpl.Model.OutputPort
+    Public ReadOnly Property OutputOutput() As Global.Braretix.Gpl.Model.Shapes.Blocks.OutputPort
       Get
         Return CType(OutputPorts("Output"), OutputPort)
       End Get
     End Property
     <System.ComponentModel.Browsable(False)> _
-    Public ReadOnly Property NumberOutput() As Global.Braretix.Gpl.Model.OutputPort
+    Public ReadOnly Property NumberOutput() As Global.Braretix.Gpl.Model.Shapes.Blocks.OutputPort
       Get
         Return CType(OutputPorts("Number"), OutputPort)
       End Get

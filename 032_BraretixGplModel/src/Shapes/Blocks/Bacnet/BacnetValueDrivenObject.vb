@@ -186,43 +186,43 @@ Namespace Shapes.Blocks.Bacnet
     End Property
 
     <System.ComponentModel.Browsable(False)> _
-    Public ReadOnly Property PriorityInput() As Global.Braretix.Gpl.Model.InputPort
+    Public ReadOnly Property PriorityInput() As Global.Braretix.Gpl.Model.Shapes.Blocks.InputPort
       Get
         Return CType(InputPorts("Priority"), InputPort)
       End Get
     End Property
     <System.ComponentModel.Browsable(False)> _
-    Public ReadOnly Property InputInput() As Global.Braretix.Gpl.Model.InputPort
+    Public ReadOnly Property InputInput() As Global.Braretix.Gpl.Model.Shapes.Blocks.InputPort
       Get
         Return CType(InputPorts("Input"), InputPort)
       End Get
     End Property
     <System.ComponentModel.Browsable(False)> _
-    Public ReadOnly Property OutOutput() As Global.Braretix.Gpl.Model.OutputPort
+    Public ReadOnly Property OutOutput() As Global.Braretix.Gpl.Model.Shapes.Blocks.OutputPort
       Get
         Return CType(OutputPorts("Output"), OutputPort)
       End Get
     End Property
     <System.ComponentModel.Browsable(False)> _
-    Public ReadOnly Property NumberOutput() As Global.Braretix.Gpl.Model.OutputPort
+    Public ReadOnly Property NumberOutput() As Global.Braretix.Gpl.Model.Shapes.Blocks.OutputPort
       Get
         Return CType(OutputPorts("Number"), OutputPort)
       End Get
     End Property
     <System.ComponentModel.Browsable(False)> _
-    Public ReadOnly Property OutOfServiceOutput() As Global.Braretix.Gpl.Model.OutputPort
+    Public ReadOnly Property OutOfServiceOutput() As Global.Braretix.Gpl.Model.Shapes.Blocks.OutputPort
       Get
         Return CType(OutputPorts("OutOfService"), OutputPort)
       End Get
     End Property
     <System.ComponentModel.Browsable(False)> _
-    Public ReadOnly Property PriorityOutput() As Global.Braretix.Gpl.Model.OutputPort
+    Public ReadOnly Property PriorityOutput() As Global.Braretix.Gpl.Model.Shapes.Blocks.OutputPort
       Get
         Return CType(OutputPorts("Priority"), OutputPort)
       End Get
     End Property
     <System.ComponentModel.Browsable(False)> _
-    Public ReadOnly Property Update() As Global.Braretix.Gpl.Model.OutputPort
+    Public ReadOnly Property Update() As Global.Braretix.Gpl.Model.Shapes.Blocks.OutputPort
       Get
         Return CType(OutputPorts("Update"), OutputPort)
       End Get
