@@ -66,6 +66,19 @@ Namespace Infragistics.Win.Misc
             End Set
         End Property
         Public Property ScrollBarLook As Object
+        Public Event MouseEnterClient As EventHandler
+        Public Event MouseLeaveClient As EventHandler
+        Public Event MouseDownClient As MouseEventHandler
+        Public Event MouseUpClient As MouseEventHandler
+        Protected Overrides Sub OnControlAdded(e As ControlEventArgs)
+            MyBase.OnControlAdded(e)
+            If e.Control Is ClientArea Then
+                AddHandler ClientArea.MouseEnter, Sub(s, a) RaiseEvent MouseEnterClient(Me, a)
+                AddHandler ClientArea.MouseLeave, Sub(s, a) RaiseEvent MouseLeaveClient(Me, a)
+                AddHandler ClientArea.MouseDown, Sub(s, a) RaiseEvent MouseDownClient(Me, a)
+                AddHandler ClientArea.MouseUp, Sub(s, a) RaiseEvent MouseUpClient(Me, a)
+            End If
+        End Sub
     End Class
 
     ''' <summary>A label with an appearance.</summary>
@@ -158,6 +171,7 @@ Namespace Infragistics.Win.Misc
         Public Property ExpansionIndicator As Integer
         Public Property SupportThemes As Boolean
         Public Property CaptionAlignment As Integer
+        Public ReadOnly Property ContentPadding As New GroupBoxContentPadding()
     End Class
 
     ''' <summary>Shows a control as a popup.</summary>
@@ -244,4 +258,16 @@ Namespace Infragistics.Win.Misc
         End Sub
     End Class
 
+End Namespace
+
+Namespace Infragistics.Win.Misc
+    Public Class GroupBoxContentPadding
+        Public Property Left As Integer
+        Public Property Top As Integer
+        Public Property Right As Integer
+        Public Property Bottom As Integer
+        Public Overrides Function ToString() As String
+            Return String.Format("{0}, {1}, {2}, {3}", Left, Top, Right, Bottom)
+        End Function
+    End Class
 End Namespace

@@ -3,6 +3,7 @@
 ' menu strip, its toolbars as tool strips, and raises ToolClick with the clicked tool.
 Imports System.ComponentModel
 Imports Infragistics.Shared
+Imports System.Runtime.Serialization
 
 Namespace Infragistics.Win.UltraWinToolbars
 
@@ -30,6 +31,7 @@ Namespace Infragistics.Win.UltraWinToolbars
         [Default]
         ImageAndText
         ImageOnlyOnToolbars
+        ImageOnlyOnMenus
         TextOnlyAlways
         TextOnlyInMenus
         DefaultForToolType
@@ -71,6 +73,7 @@ Namespace Infragistics.Win.UltraWinToolbars
         Hidden
         Standard
         VisualStudio2005
+        Raised
     End Enum
     Public Enum MenuAnimationStyle
         [Default]
@@ -96,7 +99,9 @@ Namespace Infragistics.Win.UltraWinToolbars
     Public Enum RibbonDisplayMode
         [Default]
         Normal
+        Standard
         Minimized
+        MinimizedToTabs
         AutoHide
     End Enum
     Public Enum DockWithinContainerBaseType
@@ -212,9 +217,9 @@ Namespace Infragistics.Win.UltraWinToolbars
         Public Property AppearancesLarge As New AppearancesHolder()
 
         ''' <summary>The tools of this key in the toolbars, menus and ribbon groups.</summary>
-        Public ReadOnly Property ToolInstances As List(Of ToolBase)
+        Public ReadOnly Property ToolInstances As ToolsCollection
             Get
-                Dim r As New List(Of ToolBase)
+                Dim r As New ToolsCollection(Nothing) With {.IsView = True}
                 Dim m = If(Owner Is Nothing, Nothing, Owner.ToolbarsManager)
                 If m IsNot Nothing Then r.AddRange(m.AllInstances().Where(Function(t) String.Equals(t.Key, Owner.Key, StringComparison.OrdinalIgnoreCase)))
                 Return r
@@ -269,6 +274,11 @@ Namespace Infragistics.Win.UltraWinToolbars
         Public Property HasDockedAppearance As Boolean = True
         Public Property HasFloatingAppearance As Boolean = True
         Public Property ShowInCustomizer As DefaultableBoolean
+        Public Property FillEntireRow As DefaultableBoolean
+        Public Property SelectedAppearance As AppearanceBase = New Appearance()
+        Public Property TabItemAppearance As AppearanceBase = New Appearance()
+        Public Property HotTrackTabItemAppearance As AppearanceBase = New Appearance()
+        Public Property HotTrackSelectedTabItemAppearance As AppearanceBase = New Appearance()
     End Class
 #End Region
 
@@ -283,6 +293,10 @@ Namespace Infragistics.Win.UltraWinToolbars
         Public Sub New(key As String)
             Me.Key = key
             m_SharedProps.Owner = Me
+        End Sub
+
+        Protected Sub New(info As SerializationInfo, context As StreamingContext)
+            Me.New(info.GetString("Key"))
         End Sub
 
         Friend Shared Function MenuText(caption As String) As String
@@ -358,28 +372,54 @@ Namespace Infragistics.Win.UltraWinToolbars
         End Property
 
         ''' <summary>A new instance of this tool (same type and key) for a toolbar, menu or group.</summary>
-        Friend Overridable Function CreateInstance() As ToolBase
-            Return DirectCast(Activator.CreateInstance(Me.GetType(), Key), ToolBase)
+        Friend Function CreateInstance() As ToolBase
+            Return Clone(True)
         End Function
 
-        Public Overridable Function Clone() As ToolBase
-            Dim t = CreateInstance()
-            t.SharedProps.Caption = SharedProps.Caption
-            t.SharedProps.Enabled = SharedProps.Enabled
-            t.SharedProps.Visible = SharedProps.Visible
-            t.SharedProps.Category = SharedProps.Category
-            t.SharedProps.Tag = SharedProps.Tag
-            t.SharedProps.ToolTipText = SharedProps.ToolTipText
-            t.SharedProps.AppearancesSmall = SharedProps.AppearancesSmall
-            t.SharedProps.AppearancesLarge = SharedProps.AppearancesLarge
+        ''' <summary>A copy of this tool; cloneNewInstance asks for a new instance of the key.</summary>
+        Protected Overridable Function Clone(cloneNewInstance As Boolean) As ToolBase
+            Dim t = DirectCast(Activator.CreateInstance(Me.GetType(), Key), ToolBase)
+            t.InitializeFrom(Me, cloneNewInstance)
             Return t
         End Function
+
+        Protected Overridable Sub InitializeFrom(source As ToolBase, cloneNewInstance As Boolean)
+            Key = source.Key
+        End Sub
+
+        Protected Overridable Function GetMenuUIElement(tool As ToolBase, parentElement As UIElement, menuItemContext As Object) As UIElement
+            Return New PopupMenuItemUIElement(parentElement, menuItemContext)
+        End Function
+
+        Public Event ToolClick As ToolClickEventHandler
+
+        ''' <summary>Raises ToolClick on this tool and on its manager.</summary>
+        Protected Overridable Sub OnToolClick()
+            Dim e As New ToolClickEventArgs(Me, Nothing)
+            RaiseEvent ToolClick(Me, e)
+            Dim m = ToolbarsManager
+            If m IsNot Nothing Then m.OnToolClick(e)
+        End Sub
+
+        Friend Sub RaiseToolClick(e As ToolClickEventArgs)
+            RaiseEvent ToolClick(Me, e)
+        End Sub
+
+        Public Property CustomizedImage As Image
+        Public ReadOnly Property Index As Integer
+            Get
+                Return If(m_Collection Is Nothing, -1, m_Collection.IndexOf(Me))
+            End Get
+        End Property
     End Class
 
     Public Class ButtonTool
         Inherits ToolBase
         Public Sub New(key As String)
             MyBase.New(key)
+        End Sub
+        Protected Sub New(info As SerializationInfo, context As StreamingContext)
+            MyBase.New(info, context)
         End Sub
     End Class
 
@@ -391,10 +431,14 @@ Namespace Infragistics.Win.UltraWinToolbars
     End Class
 
     Public Class StateButtonTool
-        Inherits ToolBase
+        Inherits ButtonTool
         Private m_Checked As Boolean
         Public Sub New(key As String)
             MyBase.New(key)
+        End Sub
+        Public Sub New(key As String, optionSetKey As String)
+            MyBase.New(key)
+            Me.OptionSetKey = optionSetKey
         End Sub
         Public Property MenuDisplayStyle As StateButtonMenuDisplayStyle
         Public Property ToolbarDisplayStyle As StateButtonToolbarDisplayStyle
@@ -435,7 +479,9 @@ Namespace Infragistics.Win.UltraWinToolbars
                         Next
                     End If
                 End If
-                If m IsNot Nothing Then m.OnToolClick(New ToolClickEventArgs(Me, Nothing))
+                Dim args As New ToolClickEventArgs(Me, Nothing)
+                RaiseToolClick(args)
+                If m IsNot Nothing Then m.OnToolClick(args)
             End Set
         End Property
         Public Sub InitializeChecked(value As Boolean)
@@ -474,6 +520,18 @@ Namespace Infragistics.Win.UltraWinToolbars
             Dim m = ToolbarsManager
             If m IsNot Nothing Then m.ShowPopup(Key)
         End Sub
+        Public Property Checked As Boolean
+        Public Event BeforeToolDropdown As BeforeToolDropdownEventHandler
+        Friend Sub RaiseBeforeToolDropdown(e As BeforeToolDropdownEventArgs)
+            RaiseEvent BeforeToolDropdown(Me, e)
+        End Sub
+        Public Sub ShowPopup()
+            DropDown()
+        End Sub
+        Public Sub ShowPopup(location As Point)
+            Dim m = ToolbarsManager
+            If m IsNot Nothing Then m.ShowPopup(Key, location)
+        End Sub
     End Class
 
     Public Class ListToolItem
@@ -497,6 +555,7 @@ Namespace Infragistics.Win.UltraWinToolbars
         Public Property Value As Object
         Public Property Index As Integer
         Public Property IsFirstInGroup As Boolean
+        Public Property Enabled As Boolean = True
     End Class
 
     Public Class ListToolItemsCollection
@@ -548,6 +607,13 @@ Namespace Infragistics.Win.UltraWinToolbars
                 SelectedItemIndex = If(value Is Nothing, -1, ListToolItems.IndexOf(value))
             End Set
         End Property
+        Public Property DisplayCheckmark As Boolean
+        <EditorBrowsable(EditorBrowsableState.Never)>
+        Public ReadOnly Property ListToolItemsInternal As ListToolItemsCollection
+            Get
+                Return ListToolItems
+            End Get
+        End Property
     End Class
 
     Public Class MdiWindowListTool
@@ -574,6 +640,7 @@ Namespace Infragistics.Win.UltraWinToolbars
             End Set
         End Property
         Public Property DropDownArrowStyle As DropDownArrowStyle
+        Public Property ControlName As String
     End Class
 
     Public Class ControlContainerTool
@@ -646,17 +713,24 @@ Namespace Infragistics.Win.UltraWinToolbars
             MyBase.AddRange(tools)
         End Sub
 
+        Friend IsView As Boolean
+
         Protected Overrides Sub OnItemAdded(item As ToolBase)
+            If IsView Then Return
             item.m_Collection = Me
             Dim m = Manager
             If m IsNot Nothing Then m.Invalidate()
         End Sub
 
         Protected Overrides Sub OnItemRemoved(item As ToolBase)
+            If IsView Then Return
             If item.m_Collection Is Me Then item.m_Collection = Nothing
             Dim m = Manager
             If m IsNot Nothing Then m.Invalidate()
         End Sub
+        Public Shadows Function GetEnumerator() As ToolEnumerator
+            Return New ToolEnumerator(Me.ToList())
+        End Function
     End Class
 
     Public Class OptionSet
@@ -665,6 +739,7 @@ Namespace Infragistics.Win.UltraWinToolbars
             Me.Key = key
         End Sub
         Public Property AllowAllUp As Boolean = True
+        Public Property SelectedTool As ToolBase
     End Class
 
     Public Class OptionSetCollection
@@ -927,6 +1002,13 @@ Namespace Infragistics.Win.UltraWinToolbars
                 Return m_Ribbon.Tabs.Where(Function(x) x.ContextualTabGroup Is Me).ToList()
             End Get
         End Property
+        Public Property CaptionAppearance As AppearanceBase = New Appearance()
+        Public ReadOnly Property Ribbon As Ribbon
+            Get
+                Return m_Ribbon
+            End Get
+        End Property
+        Public Property TabSettings As New ToolbarSettings()
     End Class
 
     Public Class ContextualTabGroupCollection
@@ -953,6 +1035,7 @@ Namespace Infragistics.Win.UltraWinToolbars
                 Return m_Menu.m_Ribbon.m_Manager
             End Get
         End Property
+        Public Property MaxWidth As Integer
     End Class
 
     Public Class ApplicationMenuToolAreaLeft
@@ -1049,6 +1132,11 @@ Namespace Infragistics.Win.UltraWinToolbars
                 m_Manager.Invalidate()
             End Set
         End Property
+        Public ReadOnly Property ToolbarsManager As UltraToolbarsManager
+            Get
+                Return m_Manager
+            End Get
+        End Property
     End Class
 #End Region
 
@@ -1076,6 +1164,8 @@ Namespace Infragistics.Win.UltraWinToolbars
                 End Select
             End Set
         End Property
+        Public Property AlphaBlendMode As AlphaBlendMode
+        Public Property InitialResizeAreaExtent As Integer
     End Class
 
     ''' <summary>Holds the tools, toolbars and ribbon of a form; shows them as strips and raises
@@ -1152,6 +1242,10 @@ Namespace Infragistics.Win.UltraWinToolbars
 
         Friend Sub OnToolClick(e As ToolClickEventArgs)
             RaiseEvent ToolClick(Me, e)
+        End Sub
+
+        Friend Sub OnBeforeToolDropdown(e As BeforeToolDropdownEventArgs)
+            RaiseEvent BeforeToolDropdown(Me, e)
         End Sub
 
         Public Sub BeginInit() Implements ISupportInitialize.BeginInit
@@ -1294,13 +1388,18 @@ Namespace Infragistics.Win.UltraWinToolbars
                 For Each li In list.ListToolItems
                     Dim listItem = li
                     Dim mi As New ToolStripMenuItem(li.Text) With {.Checked = li.Checked, .Image = TryCast(li.Appearance.Image, Image)}
-                    AddHandler mi.Click, Sub() RaiseEvent ToolClick(Me, New ToolClickEventArgs(tool, listItem))
+                    AddHandler mi.Click, Sub()
+                                             Dim args As New ToolClickEventArgs(tool, listItem)
+                                             tool.RaiseToolClick(args)
+                                             RaiseEvent ToolClick(Me, args)
+                                         End Sub
                     items.Add(mi)
                 Next
                 Return
             End If
             Dim item = CreateItem(tool, root, onToolbar)
             items.Add(item)
+            root.SharedProps.Items.RemoveAll(Function(i) i.Owner Is Nothing)
             root.SharedProps.Items.Add(item)
         End Sub
 
@@ -1324,6 +1423,8 @@ Namespace Infragistics.Win.UltraWinToolbars
                 FillDropDown(dd, root)
                 AddHandler dd.DropDownOpening, Sub()
                                                    Dim e As New BeforeToolDropdownEventArgs(tool)
+                                                   Dim p = TryCast(root, PopupMenuTool)
+                                                   If p IsNot Nothing Then p.RaiseBeforeToolDropdown(e)
                                                    RaiseEvent BeforeToolDropdown(Me, e)
                                                    FillDropDown(dd, root)
                                                End Sub
@@ -1363,7 +1464,10 @@ Namespace Infragistics.Win.UltraWinToolbars
                     Return
                 End If
             End If
-            RaiseEvent ToolClick(Me, New ToolClickEventArgs(tool, Nothing))
+            Dim args As New ToolClickEventArgs(tool, Nothing)
+            tool.RaiseToolClick(args)
+            If root IsNot tool Then root.RaiseToolClick(args)
+            RaiseEvent ToolClick(Me, args)
         End Sub
 
         Private Sub FillDropDown(dd As ToolStripDropDownItem, root As ToolBase)
@@ -1407,6 +1511,7 @@ Namespace Infragistics.Win.UltraWinToolbars
             Dim popup = TryCast(Tools(key), PopupMenuTool)
             If popup Is Nothing Then Return Nothing
             Dim e As New BeforeToolDropdownEventArgs(popup)
+            popup.RaiseBeforeToolDropdown(e)
             RaiseEvent BeforeToolDropdown(Me, e)
             If e.Cancel Then Return Nothing
             Dim menu As New ContextMenuStrip()
@@ -1441,7 +1546,80 @@ Namespace Infragistics.Win.UltraWinToolbars
             m_ContextMenus.TryGetValue(control, k)
             Return k
         End Function
+        Public Property AlphaBlendMode As AlphaBlendMode
+        Public Property AlwaysShowMenusExpanded As DefaultableBoolean
+        Public Property Visible As Boolean = True
+        Public Sub SaveComponentSettings()
+        End Sub
+        Public Sub LoadComponentSettings()
+        End Sub
+        Public Sub Customize()
+        End Sub
+        Public Event BeforeToolbarListDropdown As BeforeToolbarListDropdownEventHandler
+        Public Event BeforeDisplayCustomizeDialog As BeforeDisplayCustomizeDialogEventHandler
     End Class
 #End Region
 
+End Namespace
+
+Namespace Infragistics.Win.UltraWinToolbars
+    ''' <summary>The element of a menu item (the stand-in shows menu items as strip items).</summary>
+    Public Class PopupMenuItemUIElement
+        Inherits UIElement
+        Public Sub New(parent As UIElement, menuItemContext As Object)
+            MyBase.New(parent)
+            PrimaryContext = menuItemContext
+        End Sub
+    End Class
+End Namespace
+
+Namespace Infragistics.Win.UltraWinToolbars
+    Public Class ToolEnumerator
+        Implements IEnumerator(Of ToolBase)
+        Private ReadOnly m_Tools As List(Of ToolBase)
+        Private m_Index As Integer = -1
+        Public Sub New(tools As List(Of ToolBase))
+            m_Tools = tools
+        End Sub
+        Public ReadOnly Property Current As ToolBase Implements IEnumerator(Of ToolBase).Current
+            Get
+                Return m_Tools(m_Index)
+            End Get
+        End Property
+        Private ReadOnly Property Current1 As Object Implements IEnumerator.Current
+            Get
+                Return Current
+            End Get
+        End Property
+        Public Function MoveNext() As Boolean Implements IEnumerator.MoveNext
+            m_Index += 1
+            Return m_Index < m_Tools.Count
+        End Function
+        Public Sub Reset() Implements IEnumerator.Reset
+            m_Index = -1
+        End Sub
+        Public Sub Dispose() Implements IDisposable.Dispose
+        End Sub
+    End Class
+End Namespace
+
+Namespace Infragistics.Win.UltraWinToolbars
+    Public Class BeforeToolbarListDropdownEventArgs
+        Inherits System.ComponentModel.CancelEventArgs
+        Public Property ShowQuickAccessToolbarAddRemoveMenuItem As Boolean = True
+        Public Property ShowQuickAccessToolbarPositionMenuItem As Boolean = True
+        Public Property ShowCustomizeMenuItem As Boolean = True
+    End Class
+    Public Delegate Sub BeforeToolbarListDropdownEventHandler(sender As Object, e As BeforeToolbarListDropdownEventArgs)
+End Namespace
+
+Namespace Infragistics.Win.UltraWinToolbars
+    Public Class BeforeDisplayCustomizeDialogEventArgs
+        Inherits System.ComponentModel.CancelEventArgs
+        Public Sub New(customizerForm As Form)
+            Me.CustomizerForm = customizerForm
+        End Sub
+        Public ReadOnly Property CustomizerForm As Form
+    End Class
+    Public Delegate Sub BeforeDisplayCustomizeDialogEventHandler(sender As Object, e As BeforeDisplayCustomizeDialogEventArgs)
 End Namespace
