@@ -20,7 +20,7 @@ Namespace Shapes.Blocks
       End Get
     End Property
 
-    Public Overrides ReadOnly Property Category() As Model.BlockCategory
+    Public Overrides ReadOnly Property Category() As BlockCategory
       Get
         Return BlockCategory.Time
       End Get
@@ -101,7 +101,7 @@ Namespace Shapes.Blocks
       OutputPorts.Add(New OutputPort(Me, "ScanTime", PortType.Numeric))
     End Sub
 
-    Public Overrides Function Clone() As Model.Shape
+    Public Overrides Function Clone() As Shape
       Dim clonedShape As New CodeScanTime
       CopyShapeProperties(clonedShape)
       Return clonedShape

@@ -18,7 +18,7 @@ Namespace Shapes.Blocks
       End Get
     End Property
 
-    Public Overrides ReadOnly Property Category() As Model.BlockCategory
+    Public Overrides ReadOnly Property Category() As BlockCategory
       Get
         Return BlockCategory.Math
       End Get
@@ -138,7 +138,7 @@ Namespace Shapes.Blocks
       Properties.Add(New IntegerProperty("OffsetProcessing", 2, 2))
     End Sub
 
-    Public Overrides Function Clone() As Model.Shape
+    Public Overrides Function Clone() As Shape
       Dim clonedShape As New Conversion
       CopyShapeProperties(clonedShape)
       Return clonedShape

@@ -21,7 +21,7 @@ Public Class FallingEdge
     Return GetBlockImage("FallingEdge")
   End Function
 
-  Public Overrides ReadOnly Property Category() As Model.BlockCategory
+  Public Overrides ReadOnly Property Category() As BlockCategory
     Get
       Return BlockCategory.General
     End Get
@@ -92,7 +92,7 @@ Public Class FallingEdge
   ''' The parameterless constructor rebuilds the inner network and the Boolean format, then
   ''' CopyShapeProperties copies the rest.
   ''' </summary>
-  Public Overrides Function Clone() As Model.Shape
+  Public Overrides Function Clone() As Shape
     Dim clonedShape As New FallingEdge
     CopyShapeProperties(clonedShape)
     Return clonedShape

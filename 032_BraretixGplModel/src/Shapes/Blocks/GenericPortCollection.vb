@@ -70,7 +70,7 @@ Namespace Shapes.Blocks
         ''' </summary>
         ''' <param name="name">The name of the port to find.</param>
         ''' <value>The port with the given name if it exists, Nothing otherwise.</value>
-        Default Public Overloads ReadOnly Property Item(name As String) As T
+        Default Public Shadows ReadOnly Property Item(name As String) As T
             Get
                 ' Names match case-insensitively and the first match wins. Nothing is returned on
                 ' no match, and GetUniquePortName relies on that to end its loop.

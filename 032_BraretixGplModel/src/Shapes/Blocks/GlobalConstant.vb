@@ -75,7 +75,7 @@ Namespace Shapes.Blocks
         ''' <summary>
         ''' Gets the type of the resource associated with this object.
         ''' </summary>
-        Public MustOverride ReadOnly Property ResourceType() As Type Implements IResource.ResourceType
+        Public MustOverride ReadOnly Property ResourceType() As Type Implements ILimitedResource.ResourceType
 #End Region
 
 #Region " Constructor / Destructor "

@@ -45,7 +45,7 @@ Namespace Shapes.Blocks
             End Set
         End Property
 
-        Protected ReadOnly Property DisplayText() As String
+        Protected ReadOnly Property DisplayText() As String Implements ISingleOutput.DisplayText
             Get
 
                 Return PortFormat.GetFormattedSingle(Me.SingleValue, -1)
@@ -95,7 +95,7 @@ Namespace Shapes.Blocks
         ''' <summary>
         ''' We should share the first output port with subclasses
         ''' </summary>
-        Protected MustOverride ReadOnly Property Output() As IOutputPort
+        Protected MustOverride ReadOnly Property Output() As IOutputPort Implements ISingleOutput.Output
 
 
 #End Region

@@ -123,7 +123,7 @@ Namespace Shapes.Blocks
         End Property
 
         <Browsable(False)>
-        Public ReadOnly Property ResourceType() As System.Type Implements ILimitedResource.ResourcesType
+        Public ReadOnly Property ResourceType() As System.Type Implements ILimitedResource.ResourceType
             Get
                 Return GetType(InternalTimerResource)
             End Get

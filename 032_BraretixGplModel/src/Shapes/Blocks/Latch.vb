@@ -69,7 +69,7 @@ Namespace Shapes.Blocks
         ''' Return the persistent value resource index.
         ''' </summary>
         <System.ComponentModel.Browsable(False)> _
-        Public ReadOnly Property PersistentValueIndexProperty() As LimitedResourceProperty Implements IPersistentValue.PersistentValueIndexProperty
+        Public ReadOnly Property PersistentValueIndexProperty() As LimitedResourceProperty
             Get
                 Return DirectCast(Me.Properties("PersistentValueIndex"), LimitedResourceProperty)
             End Get

@@ -45,7 +45,7 @@ Namespace Shapes.Blocks
       OutputPorts.Add(New OutputPort(Me, "Output", PortType.Numeric, True))
     End Sub
 
-    Public Overrides Function Clone() As Model.Shape
+    Public Overrides Function Clone() As Shape
       Dim clonedShape As New [MulDiv]
       CopyShapeProperties(clonedShape)
       Return clonedShape

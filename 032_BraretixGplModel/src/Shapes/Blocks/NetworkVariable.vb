@@ -67,7 +67,7 @@ Namespace Shapes.Blocks
         Public MustOverride ReadOnly Property ResourceType As Type Implements ILimitedResource.ResourceType
 
         'Disable automatic resource management
-        Private Property ResourceManagementEnabled() As Boolean Implements Braretix.Gpl.Model.Configuration.ISelfResourceManageable.ResourceManagementEnabled
+        Private Property ResourceManagementEnabled() As Boolean Implements ISelfResourceManageable.ResourceManagementEnabled
             Get
                 ' Private, so it is reachable only through an ISelfResourceManageable cast, as the
                 ' CreateBlocks methods do. The flag is not serialized, and each new instance

@@ -340,7 +340,7 @@ Namespace Shapes.Blocks
         ''' A new instance is built through the parameterless constructor, so the copy gets its own
         ''' internal blocks and links before the shape properties are copied over.
         ''' </summary>
-        Public Overrides Function Clone() As Braretix.Gpl.Model.Shape
+        Public Overrides Function Clone() As Shape
             Dim cl As NetworkVariableInput = New NetworkVariableInput()
             Me.CopyShapeProperties(cl)
             Return cl

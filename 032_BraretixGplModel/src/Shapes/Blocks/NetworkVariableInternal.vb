@@ -65,7 +65,7 @@ Namespace Shapes.Blocks
         ''' Gets the type of the resource associated with this object.
         ''' </summary>
         <ComponentModel.Browsable(False)>
-        Public MustOverride ReadOnly Property ResourceType() As Type Implements IResource.ResourceType
+        Public MustOverride ReadOnly Property ResourceType() As Type Implements ILimitedResource.ResourceType
 #End Region
 
 #Region " Constructor / Destructor "

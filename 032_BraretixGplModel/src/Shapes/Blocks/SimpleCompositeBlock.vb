@@ -149,7 +149,7 @@ Namespace Shapes.Blocks
         <Browsable(True)>
         <DefaultValue(False)>
         <DCCategory("General_CategoryAttribute_Layout")>
-        Public Property Collapsed As Boolean
+        Public Property Collapsed As Boolean Implements ICollapsibleBlock.Collapsed
             Get
                 ' m_CollapseHelper is not serialized. Its initializer runs in both constructors,
                 ' so a deserialized block gets a new helper bound to itself.
@@ -161,7 +161,7 @@ Namespace Shapes.Blocks
         End Property
 
         <Browsable(False)>
-        Public ReadOnly Property CollapsedProperty As BooleanProperty
+        Public ReadOnly Property CollapsedProperty As BooleanProperty Implements ICollapsibleBlock.CollapsedProperty
             Get
                 Return m_CollapseHelper.CollapsedProperty
             End Get

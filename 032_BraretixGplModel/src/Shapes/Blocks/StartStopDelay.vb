@@ -101,7 +101,7 @@ Namespace Shapes.Blocks
         End Property
 
         'Disable automatic resource management
-        Private Property ResourceManagementEnabled() As Boolean Implements Braretix.Gpl.Model.Configuration.ISelfResourceManageable.ResourceManagementEnabled
+        Private Property ResourceManagementEnabled() As Boolean Implements ISelfResourceManageable.ResourceManagementEnabled
 
             Get
                 ' Reachable only through an ISelfResourceManageable cast. The flag is not

@@ -100,7 +100,7 @@ Namespace Shapes.Blocks
         ''' Gets the type of the resource associated with this object.
         ''' </summary>
         <ComponentModel.Browsable(False)>
-        Public ReadOnly Property ResourceType() As Type Implements IResource.ResourceType
+        Public ReadOnly Property ResourceType() As Type Implements ILimitedResource.ResourceType
             Get
                 ' Must name the same resource type that CreateProperties passes for the Index
                 ' property.
@@ -134,7 +134,7 @@ Namespace Shapes.Blocks
         ''' Gets the <c>LimitedResourceProperty</c> associated with this object.
         ''' </summary>
         <System.ComponentModel.Browsable(False)>
-        Public ReadOnly Property PersistentValueIndexProperty() As LimitedResourceProperty Implements IPersistentValue.PersistentValueIndexProperty
+        Public ReadOnly Property PersistentValueIndexProperty() As LimitedResourceProperty
             Get
                 Return CType(Properties("PersistentValueIndex"), LimitedResourceProperty)
             End Get

@@ -38,7 +38,7 @@ Namespace Shapes.Blocks
             End Set
         End Property
 
-        Public MustOverride ReadOnly Property ResourceType() As System.Type Implements ILimitedResource.ResourcesType
+        Public MustOverride ReadOnly Property ResourceType() As System.Type Implements ILimitedResource.ResourceType
 
         Private Property ResourceManagementEnabled() As Boolean Implements ISelfResourceManageable.ResourceManagementEnabled
             Get
