@@ -1326,10 +1326,10 @@ Namespace Configuration
 
     Private Shared _ResourceTypeAttributesCache As New TypeAttributesCache()
 
-    <XmlElementName("Project")>
+    <Braretix.Shared.Serialization.XmlElementName("Project")>
     Private m_Project As Project
 
-    <XmlElementName("UsedResources")>
+    <Braretix.Shared.Serialization.XmlElementName("UsedResources")>
     Private m_UsedResources As ResourceUsageCollection
 
     <NonSerialized> Private m_Relations As ResourceRelationshipCollection

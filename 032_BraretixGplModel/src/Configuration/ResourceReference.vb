@@ -116,7 +116,7 @@ Namespace Configuration
         ''' Get or set the resource type name property
         ''' </summary>
         <ComponentModel.Browsable(False)>
-        <XmlElementName("ResourceType")>
+        <Braretix.Shared.Serialization.XmlElementName("ResourceType")>
         <XmlRepresentationAttribute(XmlRepresentation.Element)>
         Public Overridable ReadOnly Property ResourceTypeName() As GenericProperty(Of String)
             Get
@@ -129,7 +129,7 @@ Namespace Configuration
         ''' Get or set the resource instance property
         ''' </summary>
         <ComponentModel.DisplayName("Resource instance")>
-        <XmlElementName("ResourceNumber")>
+        <Braretix.Shared.Serialization.XmlElementName("ResourceNumber")>
         <Range(0, 4194303)>
         <CustomEnumProvider("OnGetProjectResourceInstances", False, True, True)>
         <Operational(True)>

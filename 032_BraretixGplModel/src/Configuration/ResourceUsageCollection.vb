@@ -46,7 +46,7 @@ Namespace Configuration
       Return foundResource
     End Function
 
-    Public Function GetResource(resourceType As Type, index As Integer) As ResourceUsageInfo
+    Public Function GetResource(resourceType As Type, index As Integer) As ResourceUsageInfo Implements IResourceContainer.GetResource
       Return GetResourceInfo(resourceType, index, True)
     End Function
 

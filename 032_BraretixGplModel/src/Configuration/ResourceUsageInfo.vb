@@ -45,16 +45,16 @@ Namespace Configuration
         ''' </summary>
         <NonSerialized()> Private m_LegacyType As ResourceType = ResourceType.NotDefined
 
-        <XmlElementName("IDX")> Private m_Index As Integer
+        <Braretix.Shared.Serialization.XmlElementName("IDX")> Private m_Index As Integer
 
         <NonSerialized()> WithEvents m_ResourceUsers As ResourceUserCollection
-        <XmlElementName("TAG")> Private m_Tag As String
+        <Braretix.Shared.Serialization.XmlElementName("TAG")> Private m_Tag As String
 
         <NonSerialized()> Private m_Name As String
         <NonSerialized()> Private m_Description As String
         <NonSerialized()> Private m_ResourceManager As ResourceManager
 
-        <XmlElementName("AC")> Private m_Active As Boolean
+        <Braretix.Shared.Serialization.XmlElementName("AC")> Private m_Active As Boolean
 
         <NonSerialized()> Private m_ResourceFormat As PortFormat
         ''' <summary>
@@ -352,7 +352,8 @@ Namespace Configuration
 
 #Region " Events "
 
-        Public Event PropertyChanged(ByVal sender As Object, ByVal e As PropertyChangedEventArgs) Implements INotifyPropertyChanged.PropertyChanged, System.ComponentModel.INotifyPropertyChanged.PropertyChanged
+        Public Event PropertyChanged(ByVal sender As Object, ByVal e As PropertyChangedEventArgs) Implements INotifyPropertyChanged.PropertyChanged
+        Private Event ComponentModelPropertyChanged As System.ComponentModel.PropertyChangedEventHandler Implements System.ComponentModel.INotifyPropertyChanged.PropertyChanged
         Public Event BatchUpdateStarted(ByVal sender As Object, ByVal e As EventArgs)
         Public Event BatchUpdateFinished(ByVal sender As Object, ByVal e As EventArgs)
         Public Event IndexChanged As IndexChangedEventHandler
@@ -399,6 +400,7 @@ Namespace Configuration
         Protected Overridable Sub OnPropertyChanged(ByVal e As PropertyChangedEventArgs)
             If Not Me.EventsSuspended Then
                 RaiseEvent PropertyChanged(Me, e)
+                RaiseEvent ComponentModelPropertyChanged(Me, e)
             End If
         End Sub
 
@@ -1152,7 +1154,7 @@ Namespace Configuration
         ''' <summary>
         ''' Requires the resource to belong to a project, or the query manager is missing.
         ''' </summary>
-        Public Function BuildQuery(ByVal options As QueryBuildingOptions) As String
+        Public Function BuildQuery(ByVal options As QueryBuildingOptions) As String Implements IQueryableTarget.BuildQuery
             If Me.QueryManager Is Nothing Then
                 Throw New InvalidOperationException("Missing query manager.")
             End If

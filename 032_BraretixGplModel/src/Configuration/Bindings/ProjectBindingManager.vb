@@ -134,7 +134,7 @@ Namespace Configuration.Bindings
         ''' <summary>
         ''' Keeps track of the project
         ''' </summary>
-        <XmlElementName("Project")> _
+        <Braretix.Shared.Serialization.XmlElementName("Project")> _
         Private m_Project As Project
 
         Public ReadOnly Property Project As Project

@@ -154,7 +154,7 @@ Namespace Configuration.Variables
 
 #Region "IBindingSource"
 
-        Public ReadOnly Property IsBound() As Boolean
+        Public ReadOnly Property IsBound() As Boolean Implements IBindingSource.IsBound
             Get
                 ' True as soon as at least one outgoing binding exists.
                 Return Me.Bindings.Count() <> 0

@@ -10,7 +10,7 @@ Namespace Configuration.Variables
     <Serializable(), XmlElementName("Rule")> _
     Public Class VariableBindingRule
 
-        Inherits Component
+        Inherits Braretix.Shared.Properties.Component
 
         ''' <summary>
         ''' Hidden from browsing and XML; the rule is identified by VariableName instead.

@@ -17,7 +17,7 @@ Namespace Configuration.Variables
 
 #Region " Members "
     
-    <XmlElementName("Project")> Private m_Project As Project
+    <Braretix.Shared.Serialization.XmlElementName("Project")> Private m_Project As Project
     <NonSerialized()> Private m_SubscriptionManagers As Dictionary(Of Type, IPropertySubscriptionManager)
     ''' <summary>
     ''' Not serialized. The initializer runs in every constructor, so this is True again after

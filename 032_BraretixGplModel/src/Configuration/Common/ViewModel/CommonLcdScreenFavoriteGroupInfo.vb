@@ -7,7 +7,7 @@ Namespace Configuration.Common.ViewModel
     ''' </summary>
     <DisplayName("")>
     Public Class CommonLcdScreenFavoriteGroupInfo
-        Inherits Component
+        Inherits Braretix.Shared.Properties.Component
 
         <Browsable(False)>
         Public Overrides ReadOnly Property Name As GenericProperty(Of String)

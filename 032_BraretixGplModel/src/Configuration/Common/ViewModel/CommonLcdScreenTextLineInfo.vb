@@ -14,7 +14,7 @@ Namespace Configuration.Common.ViewModel
     ''' </summary>
     <DisplayName("")>
     Public Class CommonLcdScreenTextLineInfo
-        Inherits Component
+        Inherits Braretix.Shared.Properties.Component
 
         <Browsable(False)>
         Public Overrides ReadOnly Property Name As GenericProperty(Of String)

@@ -9,7 +9,7 @@ Namespace Configuration.Common.ViewModel
     <DisplayName("")>
     Public Class CommonLcdScreenUserInfo
         'LCD_user 
-        Inherits Component
+        Inherits Braretix.Shared.Properties.Component
 
         ''' <summary>
         ''' The implicit values 0 to 3 are used as the choice values by GetUsernames, so members

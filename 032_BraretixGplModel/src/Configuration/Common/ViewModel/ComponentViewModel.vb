@@ -15,7 +15,7 @@ Namespace Configuration.Common.ViewModel
     ''' PropertyBindingClass entries. Subclasses supply the ViewModelManager and Unregister.
     ''' </summary>
     Public MustInherit Class ComponentViewModel
-        Inherits Component
+        Inherits Braretix.Shared.Properties.Component
         Implements IDisposable
 
 #Region "Fields"
@@ -337,7 +337,7 @@ Namespace Configuration.Common.ViewModel
             GC.SuppressFinalize(Me)
         End Sub
 
-        Public Overrides Function Clone() As Component
+        Public Overrides Function Clone() As Braretix.Shared.Properties.Component
             Dim result As Component
             ' The derived type needs a public constructor taking just the model object.
             ' ExtraObject is not passed to the clone.

@@ -146,7 +146,7 @@ Namespace Configuration.Common.ViewModel
         ''' Only X and Y values are copied, matched by index; units, ranges and precision on the
         ''' target stay as they were.
         ''' </summary>
-        Public Overrides Sub CopyTo(ByVal target As Component)
+        Public Overrides Sub CopyTo(ByVal target As Braretix.Shared.Properties.Component)
             Dim lookupTargetObject = TryCast(target, LookupTableViewModel)
 
             If lookupTargetObject IsNot Nothing Then
@@ -164,7 +164,7 @@ Namespace Configuration.Common.ViewModel
 
         End Sub
 
-        Public Overrides Function Clone() As Component
+        Public Overrides Function Clone() As Braretix.Shared.Properties.Component
             ' The clone wraps the same model property; Save runs after CopyTo so the copied values
             ' are the ones saved.
             Dim newLookupTable As New LookupTableViewModel(CType(Me.ModelObject, LookupTableProperty))
