@@ -117,7 +117,7 @@ Namespace Configuration
         ''' </summary>
         <ComponentModel.Browsable(False)>
         <Braretix.Shared.Serialization.XmlElementName("ResourceType")>
-        <XmlRepresentationAttribute(XmlRepresentation.Element)>
+        <XmlRepresentationAttribute(XmlRepresentation.AsElement)>
         Public Overridable ReadOnly Property ResourceTypeName() As GenericProperty(Of String)
             Get
                 ' Holds Type.FullName, which GetResourceType compares against the resolved types.
@@ -133,7 +133,7 @@ Namespace Configuration
         <Range(0, 4194303)>
         <CustomEnumProvider("OnGetProjectResourceInstances", False, True, True)>
         <Operational(True)>
-        <XmlRepresentationAttribute(XmlRepresentation.Element)>
+        <XmlRepresentationAttribute(XmlRepresentation.AsElement)>
         Public Overridable ReadOnly Property ResourceInstance() As GenericProperty(Of Integer)
             Get
                 ' Holds the resource's displayed index (GetIndexToDisplay), not its position in

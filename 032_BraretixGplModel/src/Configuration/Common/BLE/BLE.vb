@@ -16,14 +16,14 @@ Namespace Configuration.Common.BLE
   Public Class BLEService
     Inherits Component
 
-    <XmlRepresentation(XmlRepresentation.Attribute)>
+    <XmlRepresentation(XmlRepresentation.AsAttribute)>
     Public Overrides ReadOnly Property Name As GenericProperty(Of String)
       Get
         Return MyBase.Name
       End Get
     End Property
 
-    <XmlRepresentation(XmlRepresentation.Attribute)>
+    <XmlRepresentation(XmlRepresentation.AsAttribute)>
     <ReadOnlyProperty(True)>
     Public ReadOnly Property Id() As GenericProperty(Of UInteger)
       Get
@@ -620,14 +620,14 @@ Namespace Configuration.Common.BLE
     ''' <param name="endianness">Endianness to be used when creating or binding using binary data</param>
     Public MustOverride Function GetBinaryData(ByVal endianness As Endianness) As Byte() Implements IBLEBinaryRepresentable.GetBinaryData
 
-    <XmlRepresentation(XmlRepresentation.Attribute)>
+    <XmlRepresentation(XmlRepresentation.AsAttribute)>
     Public Overrides ReadOnly Property Name As GenericProperty(Of String)
       Get
         Return MyBase.Name
       End Get
     End Property
 
-    <XmlRepresentation(XmlRepresentation.Attribute)>
+    <XmlRepresentation(XmlRepresentation.AsAttribute)>
     <ReadOnlyProperty(True)>
     Public ReadOnly Property Id() As GenericProperty(Of Integer)
       Get

@@ -18,7 +18,7 @@ Namespace Configuration.Common.BLE
     ''' <summary>
     ''' Component name.
     ''' </summary>
-    <XmlRepresentation(XmlRepresentation.Attribute)>
+    <XmlRepresentation(XmlRepresentation.AsAttribute)>
     Public Overrides ReadOnly Property Name As GenericProperty(Of String)
       Get
         ' Overridden only to attach the Attribute representation, so the name is written as an XML
@@ -38,7 +38,7 @@ Namespace Configuration.Common.BLE
     ''' <summary>
     '''characteristic Id field.
     ''' </summary>
-    <XmlRepresentation(XmlRepresentation.Attribute)>
+    <XmlRepresentation(XmlRepresentation.AsAttribute)>
     Public ReadOnly Property Id As GenericProperty(Of UInt32)
       Get
         Return DirectCast(Properties("Id"), GenericProperty(Of UInt32))
@@ -59,7 +59,7 @@ Namespace Configuration.Common.BLE
     ''' <summary>
     ''' Describes the properties that shall be associated with the Characteristic Value.
     ''' </summary>
-    <XmlRepresentation(XmlRepresentation.Attribute)>
+    <XmlRepresentation(XmlRepresentation.AsAttribute)>
     <DefaultValue(BLECharacteristicPropertyFlags.None)>
     Public ReadOnly Property PropertyFlags As GenericProperty(Of BLECharacteristicPropertyFlags)
       Get

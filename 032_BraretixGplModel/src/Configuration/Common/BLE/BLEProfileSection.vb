@@ -16,7 +16,7 @@ Namespace Configuration.Common.BLE
     ''' <summary>
     ''' Identifier of a collection of the profile.
     ''' </summary>
-    <XmlRepresentation(XmlRepresentation.Attribute)>
+    <XmlRepresentation(XmlRepresentation.AsAttribute)>
     Public Overrides ReadOnly Property Name As GenericProperty(Of String)
       Get
         ' Overridden only to attach the Attribute representation, so the name is written as an XML
