@@ -55,6 +55,8 @@ Public MustInherit Class LonMarkObject
 
     Public MustOverride Sub SendRequest(ByVal request As Drf.ObjectRequest)
 
+    Public MustOverride ReadOnly Property DatabaseFiles As GenericNetworkObjectCollection(Of DatabaseFile) Implements IDatabaseFileContainer.DatabaseFiles
+
     ''' <summary>
     ''' Status is fetched once and cached; later reads return the same object until RefreshStatus is
     ''' called.
@@ -90,7 +92,7 @@ Public MustInherit Class LonMarkObject
     End Sub
 
 #Region "Virtual Methods (XML Loadable)"
-    Public Overridable Sub InitializeFromDeviceTemplate(ByVal lmoNode As Xml.XmlNode)
+    Public Overridable Sub InitializeFromDeviceTemplate(ByVal lmoNode As Xml.XmlNode) Implements IXmlTemplateLoadable.InitializeFromDeviceTemplate
         ' Nothing to do here
     End Sub
 #End Region
