@@ -8,7 +8,7 @@ Namespace ObjectTree
 ''' </summary>
 Public MustInherit Class DisplayableObject
   Implements IDisplayableObject
-  Implements RALNEZO.Win.ISupportsValidation
+  Implements ISupportsValidation
 
   Private m_Parent As IDisplayableObject
   Private m_Actions As PowerList(Of DisplayableObjectAction)
@@ -179,11 +179,11 @@ Public MustInherit Class DisplayableObject
 
   End Sub
 
-  Public Overridable Sub Validate() Implements RALNEZO.Win.ISupportsValidation.Validate
+  Public Overridable Sub Validate() Implements ISupportsValidation.Validate
     ' Validation reaches the control only if it exists, is not disposed and implements
     ' ISupportsValidation. Otherwise nothing is checked.
-    If CurrentDisplayControl IsNot Nothing AndAlso Not CurrentDisplayControl.IsDisposed AndAlso TypeOf CurrentDisplayControl Is RALNEZO.Win.ISupportsValidation Then
-      CType(CurrentDisplayControl, RALNEZO.Win.ISupportsValidation).Validate()
+    If CurrentDisplayControl IsNot Nothing AndAlso Not CurrentDisplayControl.IsDisposed AndAlso TypeOf CurrentDisplayControl Is ISupportsValidation Then
+      CType(CurrentDisplayControl, ISupportsValidation).Validate()
     End If
   End Sub
 End Class

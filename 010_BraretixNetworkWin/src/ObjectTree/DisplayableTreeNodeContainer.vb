@@ -90,7 +90,7 @@ Namespace ObjectTree
     ''' Gets or sets the  supportsRemove.
     ''' </summary>
     ''' <value>The  supportsRemove.</value>
-    Public Property SupportsRemove() As Boolean
+    Public Property SupportsRemove() As Boolean Implements IRemovableObject.SupportsRemove
       Get
         Return m_SupportsRemove
       End Get

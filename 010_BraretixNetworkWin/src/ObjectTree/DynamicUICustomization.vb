@@ -17,7 +17,7 @@ Public MustInherit Class DynamicUICustomizationHandler
   End Sub
 
   Public MustOverride ReadOnly Property CustomizesPropertyEditors() As Boolean
-  Public MustOverride Function CanCustomizePropertyEditor(ByVal prop As ObjectProperty, ByVal editor As PropertyEditor) As Object
+  Public MustOverride Function CanCustomizePropertyEditor(ByVal prop As ObjectProperty, ByVal editor As PropertyEditor) As Boolean
   Public MustOverride Sub CustomizePropertyEditor(ByVal prop As ObjectProperty, ByVal editor As PropertyEditor)
 
 #Region " Dynamic UI Control "
@@ -46,8 +46,16 @@ Public MustInherit Class DynamicUICustomizationHandler
       RemoveHandler DynamicUIControl.Builder.EditorCreator.EditorCreated, AddressOf OnEditorCreated
     End If
 
+    InternalDispose()
+
     m_DynamicUIControl = Nothing
     m_IsDisposed = True
+  End Sub
+
+  ''' <summary>
+  ''' Releases what a handler holds; called once by Dispose while DynamicUIControl is still set.
+  ''' </summary>
+  Protected Overridable Sub InternalDispose()
   End Sub
 
   Public Sub OnEditorCreated(ByVal sender As Object, ByVal e As EditorCreatedEventArgs)

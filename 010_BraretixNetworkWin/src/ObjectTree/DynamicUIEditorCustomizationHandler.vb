@@ -7,7 +7,7 @@ Namespace ObjectTree
   ''' <summary>
   ''' A base class that allows the customization of the editors inside a [cref=PropertyContainerDynamicUI].
   ''' </summary>
-  Public Class DynamicUIEditorCustomizationHandler
+  Public MustInherit Class DynamicUIEditorCustomizationHandler
     Inherits DynamicUICustomizationHandler
 
 #Region "Properties"

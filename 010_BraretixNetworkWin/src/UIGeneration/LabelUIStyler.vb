@@ -26,7 +26,7 @@ Namespace UIGeneration
 
             ' The outer panel sizes itself to the title label plus the editors, so collapsing or
             ' emptying the group shrinks it.
-            Dim outerPanel As New Panel
+            Dim outerPanel As New LabeledPropertyGroupPanel(propGroup)
             outerPanel.AutoSize = True
             outerPanel.AutoSizeMode = AutoSizeMode.GrowAndShrink
             outerPanel.Dock = DockStyle.Top
