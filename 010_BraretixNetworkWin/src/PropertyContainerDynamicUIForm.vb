@@ -185,7 +185,7 @@ Public Class PropertyContainerDynamicUIForm
   Protected Overridable Sub RegisterDynamicUICustomizationHandlers(dynamicUIControl As PropertyContainerDynamicUI)
 
     If UICustomizationHandlersRegistrationCallback IsNot Nothing Then
-      UICustomizationHandlersRegistrationCallback(dynamicUIControl)
+      UICustomizationHandlersRegistrationCallback.Invoke(dynamicUIControl)
     End If
 
   End Sub

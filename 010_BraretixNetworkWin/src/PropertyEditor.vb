@@ -292,7 +292,7 @@ Public MustInherit Class PropertyEditor
         End Set
     End Property
 
-    Protected ReadOnly Property ControlContainer As Control
+    Protected ReadOnly Property ControlContainer As Panel
         Get
             Return Me.pnlControls
         End Get

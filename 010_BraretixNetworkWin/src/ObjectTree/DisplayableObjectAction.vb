@@ -7,6 +7,9 @@ Namespace ObjectTree
 ''' </summary>
 Public Class DisplayableObjectAction
 
+  Private m_Key As String
+  Private m_Weight As Integer
+  Private m_CustomizedWeight As Boolean
   Private m_Text As String
   Private m_Image As Image
   Private m_Callback As Action(Of DisplayableObjectAction, IDisplayableObject)
@@ -61,6 +64,48 @@ Public Class DisplayableObjectAction
       m_Shortcut = value
     End Set
   End Property
+
+  ''' <summary>
+  ''' Names the action in its collection.
+  ''' </summary>
+  Public ReadOnly Property Key As String
+    Get
+      Return m_Key
+    End Get
+  End Property
+
+  ''' <summary>
+  ''' Orders the actions of a collection, the heaviest first. Setting it marks the weight as
+  ''' customized, so the collection keeps it when it renumbers the others.
+  ''' </summary>
+  Public Property Weight As Integer
+    Get
+      Return m_Weight
+    End Get
+    Set
+      m_Weight = value
+      m_CustomizedWeight = True
+    End Set
+  End Property
+
+  Public Property CustomizedWeight As Boolean
+    Get
+      Return m_CustomizedWeight
+    End Get
+    Set
+      m_CustomizedWeight = value
+    End Set
+  End Property
+
+  Public Sub New(ByVal key As String, ByVal text As String, ByVal image As Image, ByVal callback As Action(Of DisplayableObjectAction, IDisplayableObject))
+    Me.New(text, image, callback)
+    m_Key = key
+  End Sub
+
+  Public Sub New(ByVal key As String, ByVal text As String, ByVal image As Image, ByVal callback As Action(Of DisplayableObjectAction, IDisplayableObject), ByVal queryCallback As Func(Of DisplayableObjectAction, IDisplayableObject, Boolean))
+    Me.New(text, image, callback, queryCallback)
+    m_Key = key
+  End Sub
 
   Public Sub New(ByVal text As String, ByVal image As Image, ByVal callback As Action(Of DisplayableObjectAction, IDisplayableObject))
     m_Text = text

@@ -16,6 +16,11 @@ Public Class PropertyContainerDynamicUI
 
     Public Event PropertyEditorCustomizing(ByVal sender As Object, ByVal e As DynamicUIPropertyEditorCustomizingEventArgs)
 
+    ''' <summary>
+    ''' Raised each time the editors have been built.
+    ''' </summary>
+    Public Event UIBuilt As EventHandler
+
 #End Region
 
 #Region " Data Members... "
@@ -74,6 +79,7 @@ Public Class PropertyContainerDynamicUI
     End Sub
     Public Overridable Sub BuildUI()
         m_Builder.BuildUI(Me, PropertyContainer)
+        RaiseEvent UIBuilt(Me, EventArgs.Empty)
     End Sub
 
     Protected Overridable Sub ISupportsValidation_Validate() Implements ISupportsValidation.Validate

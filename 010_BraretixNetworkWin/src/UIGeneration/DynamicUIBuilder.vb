@@ -125,6 +125,39 @@ Public Class DynamicUIBuilder
     End Sub
 
 
+    ''' <summary>
+    ''' Remembers the scroll position and the property whose editor has the focus, then disposes
+    ''' the UI built before.
+    ''' </summary>
+    Private Sub InitializeTargetControl(ByVal targetControl As Control)
+        m_ControlToFocusWhenDone = Nothing
+        m_LastPropertyFocused = Nothing
+
+        If targetControl.Controls.Count > 0 AndAlso TypeOf targetControl.Controls(0) Is ScrollableControl Then
+            m_PreviousTargetControlScrollPosition = CType(targetControl.Controls(0), ScrollableControl).AutoScrollPosition
+        End If
+
+        Dim focusedEditor As PropertyEditor = FindFocusedEditor(targetControl)
+        If focusedEditor IsNot Nothing Then
+            m_LastPropertyFocused = focusedEditor.BoundProperty
+        End If
+
+        For Each oldControl As Control In targetControl.Controls.Cast(Of Control)().ToList()
+            oldControl.Dispose()
+        Next
+        targetControl.Controls.Clear()
+    End Sub
+
+    Private Shared Function FindFocusedEditor(ByVal parent As Control) As PropertyEditor
+        For Each child As Control In parent.Controls
+            If child.ContainsFocus Then
+                If TypeOf child Is PropertyEditor Then Return CType(child, PropertyEditor)
+                Return FindFocusedEditor(child)
+            End If
+        Next
+        Return Nothing
+    End Function
+
     Private Sub FinalizeTargetControl(ByVal targetControl As Control)
         ' Assumes the first child of the target is the root panel. CType throws if it is not a
         ' ScrollableControl.
