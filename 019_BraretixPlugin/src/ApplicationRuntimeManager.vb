@@ -148,7 +148,6 @@ Public MustInherit Class ApplicationRuntimeManager
 #Region "Methods"
     Public Sub StartApplication()
         Application.EnableVisualStyles()
-        Application.SetCompatibleTextRenderingDefault(False)
 
         SetOdmInformation()
 
