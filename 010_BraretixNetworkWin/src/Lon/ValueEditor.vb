@@ -4,10 +4,10 @@ Imports Braretix.Shared.Tools
 Imports Braretix.Network.Data.Lon
 
 Namespace Lon
-<ComponentModel.DefaultEvent("ValueChanged")> _
+<System.ComponentModel.DefaultEvent("ValueChanged")> _
 Public Class ValueEditor
     Implements IObjectBindableControl
-    Implements ComponentModel.ISupportInitialize
+    Implements System.ComponentModel.ISupportInitialize
 
 #Region "Private declarations"
 
@@ -272,7 +272,7 @@ Public Class ValueEditor
         End Set
     End Property
 
-    <ComponentModel.Editor(GetType(ValueEditorListEditor), GetType(Drawing.Design.UITypeEditor)), _
+    <System.ComponentModel.Editor(GetType(ValueEditorListEditor), GetType(Drawing.Design.UITypeEditor)), _
         DesignerSerializationVisibilityAttribute(DesignerSerializationVisibility.Content), _
         Description("A list of custom enum members."), _
         Category("Braretix")> _
