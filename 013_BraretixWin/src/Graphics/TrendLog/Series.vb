@@ -1182,7 +1182,7 @@ Namespace Graphics.TrendLog
                             lRemovedElements.Add(Me(iIndex))
                         Next
 
-                        For Each item In lRemovedElements
+                        For Each item As LogPoint In lRemovedElements
                             ReceivedLogPointsWhilePausing.Remove(item)
                         Next
                     End If
