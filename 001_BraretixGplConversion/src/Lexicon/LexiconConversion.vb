@@ -5,6 +5,14 @@ Namespace Lexicon
         TranslateGfxProject = 2
         TranslateDG5Project = 4
         TranslateSnippet = 8
+        ''' <summary>
+        ''' Names the lexicon tool uses for the same tasks, after the kind of file selected.
+        ''' </summary>
+        TranslateSnippetFile = TranslateSnippet
+        Excel = CreateExcelFile
+        Gfx = TranslateGfxProject
+        DG5Text = TranslateDG5Project
+        Sptx = TranslateSnippet
     End Enum
     <Flags()> Public Enum LexiconConversionStatus
         None = 0
@@ -21,5 +29,14 @@ Namespace Lexicon
         Message = 64
         Task = 256
         Success = 512
+        ''' <summary>
+        ''' Names the lexicon tool reads: a failed task carries Error, a skipped one is shown as
+        ''' cancelled, and Error together with Success (some tasks succeeded) is "not all success".
+        ''' </summary>
+        Failed = [Error]
+        Canceled = Skipped
+        Cancelled = Skipped
+        Removed = Skipped
+        NotAllSuccess = Success
     End Enum
 End Namespace

@@ -295,6 +295,25 @@ Namespace Gfx.Rules
         End Sub
         ' InitilizeNames
 
+        ''' <summary>
+        ''' Converts the values (DefaultValue) and then the unit (FormatName) of every value
+        ''' register in the named register lists of the resource's scene manager.
+        ''' </summary>
+        Protected Overrides Function ExecuteConversion(ByVal context As ProjectFormatConversionContext, ByVal item As Object) As Boolean
+            Dim changed As Boolean = False
+            For Each registerName As String In Me.RegisterNames
+                For Each register As Object In Braretix.Shared.Tools.ObjectTools.GetAllObjectsFromQuery(item, String.Format("SceneManager/{0}", registerName))
+                    If TypeOf register Is Braretix.Gpl.Model.Configuration.Common.SmartVueValueRegister Then
+                        ' Values are read in the register's current unit, so they go first.
+                        changed = Units.ChangeValue(context, register, Me.FormatName, New String() {"DefaultValue/Value"}, Me, False) Or changed
+                        changed = Units.ChangeFormat(context, register, Me.FormatName, Me) Or changed
+                    End If
+                Next
+            Next
+            Return changed
+        End Function
+        ' ExecuteConversion
+
 
         Protected Overrides Function GetTraceItems(ByVal xmlNode As System.Xml.XmlNode) As System.Collections.Generic.List(Of String)
             Dim retVal As List(Of String) = MyBase.GetTraceItems(xmlNode)
