@@ -128,7 +128,7 @@ Partial Public Class BacnetDevice
 
 	Private ReadOnly Property SoftwareVersion As Version Implements IDeviceInformationService.SoftwareVersion
 		Get
-			If Me.State = Braretix.Network.Data.DeviceStatus.Operational Then
+			If Me.State = DeviceStatus.Operational Then
 
 				'Change to refresh the application software version manually because certain object server (BVT) doesn't support the subscription 
 				'to the value change.
@@ -422,7 +422,7 @@ Partial Public Class BacnetDevice
 		' above StateNotReadYet (-2), so leaving StateError (-3) never raises one. The event
 		' is raised while m_StateLock is still held; when marshalled through Invoke it also
 		' blocks until the handlers return.
-		If (old <> Me.m_State) AndAlso old > CType(StateNotReadYet, Braretix.Network.Data.DeviceStatus) Then
+		If (old <> Me.m_State) AndAlso old > CType(StateNotReadYet, DeviceStatus) Then
 			Me.OnDeviceStatusChanged(New DeviceStatusChangedEventArgs(Me, old, Me.m_State))
 		End If
 
@@ -582,8 +582,8 @@ Partial Public Class BacnetDevice
 
 		' Handlers are marshalled to the synchronizer's thread; the invoked call re-enters
 		' this method there, where InvokeRequired is false.
-		If Me.ObjectServer.EventSynchronizer IsNot Nothing AndAlso Me.ObjectServer.EventSynchronizer.InvokeRequired Then
-			Me.ObjectServer.EventSynchronizer.Invoke(New DeviceStatusChangedCallback(AddressOf OnDeviceStatusChanged), New Object() {e})
+		If Me.ObjectServer.Synchronizer IsNot Nothing AndAlso Me.ObjectServer.Synchronizer.InvokeRequired Then
+			Me.ObjectServer.Synchronizer.Invoke(New DeviceStatusChangedCallback(AddressOf OnDeviceStatusChanged), New Object() {e})
 		Else
 			RaiseEvent DeviceStatusChanged(Me, e)
 		End If
@@ -594,8 +594,8 @@ Partial Public Class BacnetDevice
 
 	Protected Sub OnModelTypeChanged(e As EventArgs)
 
-		If Me.ObjectServer.EventSynchronizer IsNot Nothing AndAlso Me.ObjectServer.EventSynchronizer.InvokeRequired Then
-			Me.ObjectServer.EventSynchronizer.Invoke(New ModelTypeChangedCallback(AddressOf OnModelTypeChanged), New Object() {e})
+		If Me.ObjectServer.Synchronizer IsNot Nothing AndAlso Me.ObjectServer.Synchronizer.InvokeRequired Then
+			Me.ObjectServer.Synchronizer.Invoke(New ModelTypeChangedCallback(AddressOf OnModelTypeChanged), New Object() {e})
 		Else
 			RaiseEvent ModelTypeChanged(Me, e)
 		End If
@@ -1000,7 +1000,7 @@ Partial Public Class BacnetDevice
 	''' <summary>
 	''' Reads the local date and time of the device.
 	''' </summary>
-	Public Overrides Function GetDateTime() As DateTime
+	Public Overrides Function GetDateTime() As Date
 
 		Dim dateValue As DateInfo
 		Dim values As Dictionary(Of PropertyIdentifier, Object)
@@ -1012,7 +1012,7 @@ Partial Public Class BacnetDevice
 		timeValue = DirectCast(values(PropertyIdentifier.LocalTime), TimeInfo)
 
 		' Only hour, minute and second are used from the device time.
-		Return New DateTime(dateValue.Year, dateValue.Month, dateValue.Day, timeValue.Hour, timeValue.Minute, timeValue.Second)
+		Return New Date(dateValue.Year, dateValue.Month, dateValue.Day, timeValue.Hour, timeValue.Minute, timeValue.Second)
 
 	End Function
 
@@ -1142,7 +1142,7 @@ Partial Public Class BacnetDevice
 		Dim result As ReadPropertyMultipleResult
 		Dim specification As ReadPropertyMultipleSpecification
 		Dim maxDuration As TimeSpan
-		Dim startTime As DateTime = DateTime.Now
+		Dim startTime As Date = Date.Now
 
 		' timeOut is in milliseconds but only whole seconds are kept, e.g. 2500 gives 2 s.
 		' startTime was taken before the write, so the write itself counts against the budget.
@@ -1168,7 +1168,7 @@ Partial Public Class BacnetDevice
 		currentChange = CType(-1, ProgramRequest)
 		currentState = CType(-1, ProgramState)
 
-		Do While DateTime.Now.Subtract(startTime) < maxDuration
+		Do While Date.Now.Subtract(startTime) < maxDuration
 
 			transaction.Execute()
 			result = DirectCast(transaction.ResponseObject, BcpProtocol.FieldBus.ReadPropertyMultipleSuccessResponse).ReadResult
