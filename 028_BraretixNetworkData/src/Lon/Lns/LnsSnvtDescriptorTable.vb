@@ -13,6 +13,7 @@ Namespace Lon.Lns
         Private m_Version As Byte
         Private m_Loading As Boolean = False
         Private m_DeviceMemory As LnsDeviceMemory
+        Private m_Device As LnsDevice
         Private m_Loaded As Boolean = False
         ''' <summary>
         ''' Caches the two-byte table entry per network-variable index, filled on the first read of
@@ -330,7 +331,7 @@ Namespace Lon.Lns
         Public Overrides Sub WriteTypeIndex(nv As NetworkVariable, value As Byte)
             If [ReadOnly] Then Return
             ' A single write recalculates both checksums immediately.
-            SetTypeIndex(CType(nv, LnsNetworkVariable).Index, DeviceMemoryActions.RecalculateBothCheckSums, value)
+            SetTypeIndex(CByte(CType(nv, LnsNetworkVariable).Index), DeviceMemoryActions.RecalculateBothCheckSums, value)
         End Sub
 
         ''' <summary>
@@ -345,7 +346,7 @@ Namespace Lon.Lns
             ' through the single-value overload, so both checksums are recalculated once for the
             ' batch. An empty dictionary leaves key as Nothing, and nothing is written.
             For Each key In values.Keys
-                SetTypeIndex(CType(key, LnsNetworkVariable).Index, DeviceMemoryActions.NoAction, values(key))
+                SetTypeIndex(CByte(CType(key, LnsNetworkVariable).Index), DeviceMemoryActions.NoAction, values(key))
             Next
             If key IsNot Nothing Then WriteTypeIndex(key, values(key))
         End Sub
