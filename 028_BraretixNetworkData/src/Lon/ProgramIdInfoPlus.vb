@@ -14,9 +14,8 @@ Namespace Lon
         ''' <summary>The answer to "update the template from a more recent XIF?" for this program id.</summary>
         Public Property UpdateTemplateQuestionResult As New Lns.QuestionArgs
 
-        Public Sub New(programId As String, deviceTemplateName As String)
+        Public Sub New(programId As String)
             MyBase.New(programId)
-            Me.DeviceTemplateName = deviceTemplateName
         End Sub
 
     End Class

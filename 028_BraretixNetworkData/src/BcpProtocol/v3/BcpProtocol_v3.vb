@@ -16,6 +16,7 @@ Namespace BcpProtocol.v3
   Public Enum BcpServiceClass
     FieldBus
     Database
+    DeviceMgmt
   End Enum
 
   ''' <summary> Doit rester en phase avec le enum du même nom de Diban. </summary>
