@@ -133,11 +133,11 @@ Public Class ScheduleCalendarObjectsManager
 		Return dic
 	End Function
 
-	Public Function ScheduleExists(index As Integer) As Boolean Implements IScheduleXmlDatabaseTransformService.ScheduleExists
+	Public Function ScheduleExists(index As Integer) As Boolean Implements IScheduleCalendarDataHolder.ScheduleExists
 		' Must build the key the same way as SetScheduleCalendarResource.
 		Return Schedules.ContainsKey("Schedule" & index)
 	End Function
-	Public Function CalendarExists(index As Integer) As Boolean Implements ICalendarXmlDatabaseTransformService.CalendarExists
+	Public Function CalendarExists(index As Integer) As Boolean Implements IScheduleCalendarDataHolder.CalendarExists
 		Return Calendars.ContainsKey("Calendar" & index)
 	End Function
 
@@ -164,7 +164,7 @@ Public Class ScheduleCalendarObjectsManager
 		' A scratch schedule at index -1. Enumerated is only the starting type, and LoadXml
 		' sets the actual TypeCode.
 		Dim schedule As Model.Data.Schedule = ObjectCreator.GetObjectInstance(Of Model.Data.Schedule)(ScheduleType.Enumerated, -1)
-		schedule.LoadXml(xml)
+		schedule.LoadXml(xml, False, False)
 		Select Case schedule.TypeCode
 			Case ScheduleType.Boolean
 				Return New BooleanFormat
@@ -217,7 +217,7 @@ Public Class ScheduleCalendarObjectsManager
 	''' kind, so calling this again with the same items fails. Items of neither kind are
 	''' ignored.
 	''' </summary>
-	Public Sub SetScheduleCalendarResource(items As List(Of ResourceUsageInfo)) Implements IScheduleXmlDatabaseTransformService.SetScheduleCalendarResource, ICalendarXmlDatabaseTransformService.SetScheduleCalendarResource
+	Public Sub SetScheduleCalendarResource(items As List(Of ResourceUsageInfo))
 		For Each item As ResourceUsageInfo In items
 			Select Case True
 				Case TypeOf item Is IScheduleXmlConfigurationResource

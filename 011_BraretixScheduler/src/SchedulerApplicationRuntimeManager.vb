@@ -105,6 +105,10 @@ Public Class SchedulerApplicationRuntimeManager
 	''' </summary>
 	''' <param name="args">The arguments</param>
 	''' <param name="isPlugin">The variable isPlugin</param>
+	Public Shared Sub InitializeDll(dllPath As String)
+		InitializeDll(Nothing, False)
+	End Sub
+
 	Public Shared Sub InitializeDll(args As String(), isPlugin As Boolean)
 
 		' Set before the instance is created, because SetOdmInformation reads this shared

@@ -269,7 +269,7 @@ Public Class SchedulerManageBase
 
 	Private Sub SchedulerApplication_PropertyChanged(sender As Object, e As PropertyChangedArgs)
 		Select Case e.PropertyName
-			Case NameOf(SchedulerApplication.Closing)
+			Case "Closing"
 				' Unsubscribing first makes the change list build only once per application,
 				' even if Closing is raised again.
 				RemoveEventHandlers()
@@ -392,12 +392,12 @@ Public Class SchedulerManageBase
 		dataObject = Me.Application.GetSchedulerObject(ConfigType, ObjectIndex)
 		Dim found As Boolean = dataObject IsNot Nothing
 		If (Not found) Then
-			dataObject = Me.Application.GetFirstAvailableObject(ConfigType)
+			dataObject = Me.Application.GetFirstAvailableObject(ConfigType, True)
 		End If
 
 		If (Not String.IsNullOrEmpty(InputXml)) Then
 			If (found) Then
-				dataObject.LoadXml(InputXml, True)
+				dataObject.LoadXml(InputXml, True, False)
 			End If
 		End If
 

@@ -56,7 +56,7 @@ Public Class SchedulerManager
     ''' </summary>
     Private Function ToBinary(Of T)(xml As String) As Byte()
         Dim scheduleBinary = ObjectCreator.GetObjectInstance(Of T)(Model.Enums.ScheduleType.Enumerated, -1)
-        DirectCast(scheduleBinary, ISchedulerBinaryObject).LoadXml(xml)
+        DirectCast(scheduleBinary, ISchedulerBinaryObject).LoadXml(xml, False, False)
         Return DirectCast(scheduleBinary, ISchedulerBinaryObject).GetBuffer
     End Function
 

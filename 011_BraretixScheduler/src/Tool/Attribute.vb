@@ -1,6 +1,6 @@
 Imports NLog
 Imports System.Reflection.Emit
-Imports Generic
+Imports Braretix.Scheduler.Tool.Generic
 Imports Braretix.Scheduler.Model.Enums
 Imports Braretix.Scheduler.UI
 Imports Braretix.Scheduler.Utils

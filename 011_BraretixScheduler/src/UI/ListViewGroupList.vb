@@ -119,7 +119,7 @@ Namespace UI
 
 #Region "Public"
 
-        Public Sub OnPropertyChanged(name As String, value As UltraListViewGroup)
+        Public Sub OnPropertyChanged(name As String, value As Infragistics.Win.UltraWinListView.UltraListViewGroup)
 
             ' Manual blocks re-entry. Group changes made by a rule's action call back here and
             ' return at once instead of recursing.

@@ -348,7 +348,7 @@ Namespace Model.Data
         ''' True when at least one valid entry selects the day; invalid entries never count. Once
         ''' the result is true, OrElse skips the checks of the remaining entries.
         ''' </summary>
-        Public Function IsDaySelected(ByVal day As Day) As Boolean
+        Public Function IsDaySelected(ByVal day As Infragistics.Win.UltraWinSchedule.Day) As Boolean
             Dim result As Boolean = False
             For Each entry In Me.CalendarEntries
                 If entry.IsValidData Then

@@ -305,7 +305,7 @@ Namespace Model.Data
             Return String.Format("{0}: type {1} : value {2}", TypeName(Me), Me.DataType.ToString, DataString)
         End Function
 
-        Public Function IsDaySelected(ByVal value As Day) As Boolean
+        Public Function IsDaySelected(ByVal value As Infragistics.Win.UltraWinSchedule.Day) As Boolean
             Select Case Me.DataType
                 Case RecurringType.Date
                     Return Me.Date.IsDaySelected(value)

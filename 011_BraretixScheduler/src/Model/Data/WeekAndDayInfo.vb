@@ -285,7 +285,7 @@ Namespace Model.Data
         ''' <summary>
         ''' A day matches only when its weekday, week of month and month all match.
         ''' </summary>
-        Public Function IsDaySelected(ByVal value As Day) As Boolean
+        Public Function IsDaySelected(ByVal value As Infragistics.Win.UltraWinSchedule.Day) As Boolean
             Dim Result As Boolean = True
 
             Result = IsWeekDaySelected(System.Convert.ToInt32(value.DayOfWeek.DayOfTheWeek)) AndAlso

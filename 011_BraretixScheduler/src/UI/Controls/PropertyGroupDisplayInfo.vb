@@ -69,6 +69,18 @@ Public Class PropertyGroupStateInfo(Of T, G As IList(Of P), P)
         Me.NotSelectedValue = notSelectedValue
     End Sub
 
+    ''' <summary>
+    ''' When Value takes the selected state, every other item is set to the not-selected state.
+    ''' </summary>
+    Protected Overrides Function ActionEx(items As G, Value As P) As Boolean
+        Dim result As Boolean = False
+        If Value Is Nothing OrElse Not Object.Equals(Me.GetPropertyValue(Value), Me.SelectedValue) Then Return result
+        For Each item As P In items
+            If Not Object.Equals(item, Value) Then Me.SetPropertyValue(item, Me.NotSelectedValue)
+        Next
+        Return result
+    End Function
+
     Public Overrides Function Action(items As Object, value As Object) As Boolean
         Return Me.ActionEx(CType(items, G), CType(value, P))
     End Function

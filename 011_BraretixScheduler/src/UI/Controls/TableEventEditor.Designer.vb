@@ -32,7 +32,7 @@ Partial Class TableEventEditor
         Me.UltraCalendarInfo1 = New Infragistics.Win.UltraWinSchedule.UltraCalendarInfo(Me.components)
         Me.UltraCalendarLook1 = New Infragistics.Win.UltraWinSchedule.UltraCalendarLook(Me.components)
         Me.PanelPaddingGroupDateTime = New System.Windows.Forms.Panel()
-        Me.AppointmentEditor1 = New Braretix.Scheduler.UI.Controls.AppointmentEditor()
+        Me.AppointmentEditor1 = New Braretix.Scheduler.AppointmentEditor()
         Me.UltraTabPageControl2 = New Infragistics.Win.UltraWinTabControl.UltraTabPageControl()
         Me.CalendarEntryProperties1 = New Braretix.Scheduler.UI.Controls.CalendarEntryProperties()
         Me.UltraTabControl1 = New Infragistics.Win.UltraWinTabControl.UltraTabControl()
@@ -193,7 +193,7 @@ Partial Class TableEventEditor
     Friend WithEvents UltraTabPageControl2 As Infragistics.Win.UltraWinTabControl.UltraTabPageControl
     Friend WithEvents PanelPaddingGroupDateTime As System.Windows.Forms.Panel
     Friend WithEvents PanelPaddingBacground As System.Windows.Forms.Panel
-    Friend WithEvents AppointmentEditor1 As Braretix.Scheduler.UI.Controls.AppointmentEditor
+    Friend WithEvents AppointmentEditor1 As Braretix.Scheduler.AppointmentEditor
     Friend WithEvents CalendarEntryProperties1 As CalendarEntryProperties
 End Class
 End Namespace

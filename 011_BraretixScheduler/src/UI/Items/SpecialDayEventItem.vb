@@ -370,7 +370,7 @@ Namespace UI.Items
             Return WeekDay.Equals(StaticWeekDayMenu.Any) OrElse weekDayNumber.Equals(CInt(WeekDay))
         End Function
 
-        Public Function IsDaySelected(value As Day) As Boolean
+        Public Function IsDaySelected(value As Infragistics.Win.UltraWinSchedule.Day) As Boolean
             Select Case DataType
                 Case Model.Enums.RecurringType.DateRange
                     ' A date range is checked only against its start and end fields. Day, Month,
@@ -387,19 +387,19 @@ Namespace UI.Items
             End Select
         End Function
 
-        Private Function IsDayInRangeYear(value As Day) As Boolean
+        Private Function IsDayInRangeYear(value As Infragistics.Win.UltraWinSchedule.Day) As Boolean
             Return DateRangeYearStart = StaticYearMenu.Any OrElse _
             DateInfo.ToYear(DateRangeYearStart) <= value.Month.Year.YearNumber AndAlso _
             DateInfo.ToYear(DateRangeYearEnd) + 1900 >= value.Month.Year.YearNumber
         End Function
 
-        Private Function IsDayInRangeMonth(value As Day) As Boolean
+        Private Function IsDayInRangeMonth(value As Infragistics.Win.UltraWinSchedule.Day) As Boolean
             Return DateRangeMonthStart = StaticMonthMenu.Any OrElse _
             CInt(DateRangeMonthStart) <= value.Month.MonthNumber AndAlso _
             CInt(DateRangeMonthEnd) >= value.Month.MonthNumber
         End Function
 
-        Private Function IsDayInRangeDay(value As Day) As Boolean
+        Private Function IsDayInRangeDay(value As Infragistics.Win.UltraWinSchedule.Day) As Boolean
             Return DateRangeDayStart = StaticDayMenu.Any OrElse _
             CInt(DateRangeDayStart) <= value.DayNumber AndAlso _
             CInt(DateRangeDayEnd) >= value.DayNumber

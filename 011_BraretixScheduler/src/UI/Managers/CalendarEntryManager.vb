@@ -507,7 +507,7 @@ Namespace UI.Managers
             Dim rValue As New List(Of SpecialDayEventItem)
             SetDefaultItemByNumericValue(ComboBoxRecurringType, 0)
 
-            For Each item As Day In value.TheseDays
+            For Each item As Infragistics.Win.UltraWinSchedule.Day In value.TheseDays
                 ' Initialize clears ResultValue, so GetItem builds a separate item for each day.
                 ' Without it every list entry would be the same object, left holding the last day.
                 ' The other loops below rely on the same step.

@@ -25,7 +25,7 @@ Namespace UI.Managers
         Protected Property Logger As Logger = LogManager.GetLogger(LoggerNameProvider.UI)
 
         Private m_Application As SchedulerApplication
-        Private m_TheseDays As New List(Of Day)
+        Private m_TheseDays As New List(Of Infragistics.Win.UltraWinSchedule.Day)
         Private m_TheseWeeks As New Dictionary(Of Integer, ConnectedDays)
         Private m_DateRanges As New List(Of ConnectedDays)
         Private m_DateRangeMonth As New List(Of MultipleItems(Of Interval, Integer))
@@ -51,7 +51,7 @@ Namespace UI.Managers
         ''' En Entrée, on a une collection de Day. 
         ''' A partir de cette collection, on calcule les propriétés ci dessous afin de renseigner l'utilisateur avec les descriptions correspondantes
         ''' </summary>
-        Public ReadOnly Property TheseDays As List(Of Day)
+        Public ReadOnly Property TheseDays As List(Of Infragistics.Win.UltraWinSchedule.Day)
             Get
                 Return m_TheseDays
             End Get
@@ -155,7 +155,7 @@ Namespace UI.Managers
         ''' <summary>
         ''' Creates collections of elements
         ''' </summary>
-        Public Sub GroupsConstruction(ByVal items As List(Of Day))
+        Public Sub GroupsConstruction(ByVal items As List(Of Infragistics.Win.UltraWinSchedule.Day))
 
             'Create a sorted list of days (according to date)
             Dim dayList As New SortedList(Of Date, Day)
@@ -167,7 +167,7 @@ Namespace UI.Managers
             ' ranges.
             Me.InitializeCollections()
             'Loop day list
-            For Each d As Day In items
+            For Each d As Infragistics.Win.UltraWinSchedule.Day In items
                 ' Days feed every grouping in input order, so the lists keep first-seen order, not
                 ' date order. A date that appears twice in items makes dayList.Add throw
                 ' ArgumentException, leaving the collections partly filled.
@@ -205,7 +205,7 @@ Namespace UI.Managers
 
             ' SortedList values come out in ascending date order, so a date that IsConnecting
             ' rejects closes the current range for good, and ranges are added in ascending order.
-            For Each d As Day In items.Values
+            For Each d As Infragistics.Win.UltraWinSchedule.Day In items.Values
                 If range Is Nothing Then
                     'Starts with the first item
                     range = New ConnectedDays(Me.Application.DateFormat, d.Date, d.Date)
@@ -243,7 +243,7 @@ Namespace UI.Managers
         Private Sub RemoveSingleDayInDateRange(ByVal dateRange As ConnectedDays)
             ' Backwards, so removing a day does not shift the days still to be checked.
             For i As Integer = Me.TheseDays.Count - 1 To 0 Step -1
-                Dim d As Day = Me.TheseDays.Item(i)
+                Dim d As Infragistics.Win.UltraWinSchedule.Day = Me.TheseDays.Item(i)
                 If dateRange.IsInsideRange(d.Date) Then
                     Me.TheseDays.Remove(d)
                 End If
@@ -253,7 +253,7 @@ Namespace UI.Managers
         Private Sub CreateSingleDayInMonthColllection()
 
             Me.DaysOfMonth.Clear()
-            For Each d As Day In TheseDays
+            For Each d As Infragistics.Win.UltraWinSchedule.Day In TheseDays
                 ' TheseDays no longer holds days inside multi-day ranges, so only the remaining
                 ' days contribute their day numbers, each once.
                 Me.ListCheck(Of Integer)(d.DayNumber, Me.DaysOfMonth)
@@ -447,7 +447,7 @@ Namespace UI.Managers
 
         End Sub
 
-        Public Sub SetMonthViewMenuDescription(ByVal menu As PopupMenuTool, ByVal items As List(Of Day))
+        Public Sub SetMonthViewMenuDescription(ByVal menu As PopupMenuTool, ByVal items As List(Of Infragistics.Win.UltraWinSchedule.Day))
             ' GroupsConstruction runs outside the Try, so an exception while grouping reaches the
             ' caller instead of the log.
             Me.GroupsConstruction(items)
@@ -467,7 +467,7 @@ Namespace UI.Managers
             End Try
         End Sub
 
-        Public Sub SetDateRangeMenuDescription(ByVal menu As PopupMenuTool, ByVal items As List(Of Day))
+        Public Sub SetDateRangeMenuDescription(ByVal menu As PopupMenuTool, ByVal items As List(Of Infragistics.Win.UltraWinSchedule.Day))
             Me.GroupsConstruction(items)
             Try
                 SetMenuTool(menu, EffectiveDateRangeMenu.ThisEffectiveDateRange, GetThisDateRangeDescription)

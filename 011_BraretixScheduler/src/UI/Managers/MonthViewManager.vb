@@ -178,7 +178,7 @@ Namespace UI.Managers
         ''' </summary>
         Private Sub m_MonthView_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles m_MonthView.MouseDown
             If e.Button = Windows.Forms.MouseButtons.Right Then
-                Dim selectedDay As Day = Me.MonthView.GetDayFromPoint(e.Location)
+                Dim selectedDay As Infragistics.Win.UltraWinSchedule.Day = Me.MonthView.GetDayFromPoint(e.Location)
                 If Not selectedDay Is Nothing AndAlso Not selectedDay.Selected Then
                     If Not My.Computer.Keyboard.CtrlKeyDown Then
                         ClearSelectedDays()

@@ -201,7 +201,7 @@ Namespace UI.Managers
                         ' range, so highlights left from an earlier range are cleared.
                         For currentDay As Integer = 1 To visibleMonth.Month.DaysInMonth Step 1
                             Dim date1 As New DateTime(visibleMonth.Month.Year.YearNumber, visibleMonth.Month.MonthNumber, currentDay)
-                            Dim day1 As Day = Me.MonthView.CalendarInfo.GetDay(date1, True)
+                            Dim day1 As Infragistics.Win.UltraWinSchedule.Day = Me.MonthView.CalendarInfo.GetDay(date1, True)
                             ' An invalid range clears every visible day, so an invalid period
                             ' shows no highlight, only the pink background and the message.
                             day1.Selected = validRange AndAlso IsDaySelected(day1)
@@ -247,7 +247,7 @@ Namespace UI.Managers
                 Me.CalendarEntryManager.DateTimeDateRangeEnd.Day, Me.CalendarEntryManager.DateTimeDateRangeEnd.Month, Me.CalendarEntryManager.DateTimeDateRangeEnd.Year, Me.ScheduleManager.Application.DateRangeAnyRuleOnAction)
         End Function
 
-        Private Function IsDaySelected(ByVal value As Day) As Boolean
+        Private Function IsDaySelected(ByVal value As Infragistics.Win.UltraWinSchedule.Day) As Boolean
             Return Braretix.Scheduler.Tool.[Date].IsDaySelected(value, Me.CalendarEntryManager.DateTimeDateRangeStart.Day, Me.CalendarEntryManager.DateTimeDateRangeStart.Month, Me.CalendarEntryManager.DateTimeDateRangeStart.Year, Me.CalendarEntryManager.DateTimeDateRangeEnd.Day, Me.CalendarEntryManager.DateTimeDateRangeEnd.Month, Me.CalendarEntryManager.DateTimeDateRangeEnd.Year, Application.DateRangeAnyRuleOnAction)
         End Function
 

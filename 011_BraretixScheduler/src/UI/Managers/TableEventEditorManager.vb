@@ -148,7 +148,7 @@ Namespace UI.Managers
         ''' Handles this manager's own PropertyChanged. When no type is chosen in the combo and
         ''' exactly one list item is selected, that item is shown.
         ''' </summary>
-        Private Sub TableEventEditorPropertyChanged(sender As Object, e As Events.PropertyChangedArgs) Handles Me.PropertyChanged
+        Private Sub TableEventEditorPropertyChanged(sender As Object, e As Model.Events.PropertyChangedArgs) Handles Me.PropertyChanged
             If Me.CalendarEntryManager.ComboBoxType.SelectedItem Is Nothing AndAlso Me.Application.ScheduleManager.ListViewManager.ListView.SelectedItems.Count = 1 Then
                 Me.CalendarEntryManager.ShowItem(DirectCast(Me.Application.ScheduleManager.ListViewManager.ListView.SelectedItems(0), Items.SpecialDayEventItem))
             End If
@@ -158,7 +158,7 @@ Namespace UI.Managers
         ''' Selection and edit notices are passed on unchanged. For AppointmentRange and
         ''' EventValueChanged, NewPropertyValue carries the changed appointment.
         ''' </summary>
-        Private Sub EventManagerPropertyChanged(sender As Object, e As Events.PropertyChangedArgs)
+        Private Sub EventManagerPropertyChanged(sender As Object, e As Model.Events.PropertyChangedArgs)
             Select Case e.PropertyName
                 Case "SelectedAppointments", "AfterAppointmentEdited", "BeforeAppointmentEdited"
                     RaiseEvent PropertyChanged(Me, e)

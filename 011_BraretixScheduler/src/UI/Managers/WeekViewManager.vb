@@ -87,7 +87,7 @@ Namespace UI.Managers
             'copy every thing
             ChangingWeekViewByCopyDay(Nothing)
 
-            Dim startDay As Day = DayView.CalendarInfo.GetDay(GetFirstDayDate, False)
+            Dim startDay As Infragistics.Win.UltraWinSchedule.Day = DayView.CalendarInfo.GetDay(GetFirstDayDate, False)
             ' Pastes into every visible day, the source day included, starting at the first one.
             PasteAppointments(startDay, startDay.DayNumber + MaximumWeeksVisible - 1, GetSavedItems)
 
@@ -133,7 +133,7 @@ Namespace UI.Managers
             ChangingWeekViewByCopyDay(Nothing)
 
             Dim firstDay As Date = GetFirstDayDate()
-            Dim mondayDay As Day = Nothing
+            Dim mondayDay As Infragistics.Win.UltraWinSchedule.Day = Nothing
 
             ' Here MaximumWeeksVisible is used as the number of visible days.
             Select Case MaximumWeeksVisible
@@ -158,7 +158,7 @@ Namespace UI.Managers
         ''' startDay must be a DayOfWeek name such as "Monday". The search goes forward from the
         ''' first day of the week.
         ''' </summary>
-        Private Function GetUltraWinScheduleDay(ByVal startDay As String) As Day
+        Private Function GetUltraWinScheduleDay(ByVal startDay As String) As Infragistics.Win.UltraWinSchedule.Day
             Dim firstDay As Date = GetFirstDayDate()
             While Not firstDay.DayOfWeek.ToString.Equals(startDay)
                 firstDay = firstDay.AddDays(1)
@@ -228,8 +228,8 @@ Namespace UI.Managers
             PasteSavedItems()
         End Sub
 
-        Private Sub PasteAppointments(ByVal startday As Day, ByVal endDayNumber As Integer, ByVal items As List(Of DCAppointment))
-            Dim currentDay As Day = startday
+        Private Sub PasteAppointments(ByVal startday As Infragistics.Win.UltraWinSchedule.Day, ByVal endDayNumber As Integer, ByVal items As List(Of DCAppointment))
+            Dim currentDay As Infragistics.Win.UltraWinSchedule.Day = startday
             Dim lastDay As Date = GetLastDayDate()
             ' Runs endDayNumber - DayNumber + 1 times. Past the last visible day it wraps to the
             ' first, so a range that starts mid-week still covers the days before the start.
@@ -243,7 +243,7 @@ Namespace UI.Managers
             Next
         End Sub
 
-        Private Sub PasteItemsToDay(ByVal day As Day, ByVal items As List(Of DCAppointment))
+        Private Sub PasteItemsToDay(ByVal day As Infragistics.Win.UltraWinSchedule.Day, ByVal items As List(Of DCAppointment))
             ' Pasting replaces the day's events instead of adding to them.
             day.Appointments.Clear()
             For Each item As DCAppointment In items

@@ -84,7 +84,7 @@ Namespace Model.Data.IP
             UpdateDayOfWeek(EndDate)
         End Sub
 
-        Public Overrides Function GetDateStatus(day As System.DateTime) As ItemStats
+        Public Overrides Function GetDateStatus(day As System.DateTime) As Model.Enums.ItemStats
 
             If Not [Date].IsDateRangeValid(StartDate, EndDate, True) Then
                 Return ItemStats.DateInvalid

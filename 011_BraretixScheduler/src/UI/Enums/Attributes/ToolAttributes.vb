@@ -233,7 +233,7 @@ Namespace UI.Enums.Attributes
             Me.New(value, displayname, numericvalue, itemId, parentIds, typevalue, stateSetKey, isFirstInGroup, resourceImageKey, buttons, shortcut, specialItem, False)
         End Sub
 
-        Public Sub New(ByVal value As Object, ByVal displayname As String, ByVal numericvalue As Integer, ByVal itemId As ToolIds, ByVal parentIds As ToolIds(), ByVal typevalue As System.Type, ByVal stateSetKey As String, ByVal isFirstInGroup() As Boolean, ByVal resourceImageKey As String, ByVal buttons As ToolbarButtons, ByVal shortcut As Windows.Forms.Shortcut)
+        Public Sub New(ByVal value As Object, ByVal displayname As String, ByVal numericvalue As Integer, ByVal itemId As ToolIds, ByVal parentIds As ToolIds(), ByVal typevalue As System.Type, Optional ByVal stateSetKey As String = "", Optional ByVal isFirstInGroup() As Boolean = Nothing, Optional ByVal resourceImageKey As String = "", Optional ByVal buttons As ToolbarButtons = ToolbarButtons.None, Optional ByVal shortcut As Windows.Forms.Shortcut = Windows.Forms.Shortcut.None)
             Me.New(value, displayname, numericvalue, itemId, parentIds, typevalue, stateSetKey, isFirstInGroup, resourceImageKey, buttons, shortcut, False, False)
         End Sub
 
