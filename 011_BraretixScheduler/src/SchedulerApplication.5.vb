@@ -216,15 +216,15 @@ Partial Public Class SchedulerApplication
 
             Case False
 
-                If TypeOf value Is Schedule Then
+                If TypeOf value Is Model.Data.Schedule Then
                     ControlType = ControlType.ScheduleType
                     ' The value editor is updated for this schedule before the manager is cleared
                     ' and reloaded.
-                    ScheduleManager.UpdateValueEditor(CType(value, Schedule))
+                    ScheduleManager.UpdateValueEditor(CType(value, Model.Data.Schedule))
                     ScheduleManager.Clear()
-                    ScheduleManager.Load(PlatForm.GetAppointmentsFromWeekSchedule(CType(value, Schedule)),
-                                         PlatForm.GetScheduleSpecialDayEventItems(CType(value, Schedule)),
-                                         CType(value, Schedule))
+                    ScheduleManager.Load(PlatForm.GetAppointmentsFromWeekSchedule(CType(value, Model.Data.Schedule)),
+                                         PlatForm.GetScheduleSpecialDayEventItems(CType(value, Model.Data.Schedule)),
+                                         CType(value, Model.Data.Schedule))
 
                     UpdateScheduleTypeInfo()
                     ' The event is raised after loading, so listeners read the new schedule's
@@ -234,7 +234,7 @@ Partial Public Class SchedulerApplication
                 Else
                     ControlType = ControlType.CalendarType
                     CalendarManager.Clear()
-                    CalendarManager.Load(PlatForm.GetCalendarSpecialDayEventItems((CType(value, Calendar))))
+                    CalendarManager.Load(PlatForm.GetCalendarSpecialDayEventItems((CType(value, Model.Data.Calendar))))
                     RaiseEvent PropertyChanged(Me, New PropertyChangedArgs(Me, value, Nothing, "Calendar"))
                 End If
             Case Else

@@ -80,7 +80,7 @@ Partial Public Class SchedulerApplication
     Private m_TimeFormat As String
     Private m_ScheduleManager As ScheduleManager
     Private m_CalendarManager As CalendarManager
-    Private m_Functions As Dictionary(Of String, List(Of Command)) = New Dictionary(Of String, List(Of Command))
+    Private m_Functions As Dictionary(Of String, List(Of UI.Enums.Command)) = New Dictionary(Of String, List(Of UI.Enums.Command))
     Private m_MainMenu As UltraToolbar
     Private m_Toolbar As UltraToolbar
     Private m_StatusBar As Infragistics.Win.UltraWinStatusBar.UltraStatusBar
@@ -441,7 +441,7 @@ Partial Public Class SchedulerApplication
         End Set
     End Property
 
-    Public ReadOnly Property Functions() As Dictionary(Of String, List(Of Command))
+    Public ReadOnly Property Functions() As Dictionary(Of String, List(Of UI.Enums.Command))
         Get
             Return m_Functions
         End Get

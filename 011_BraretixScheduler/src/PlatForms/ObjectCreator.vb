@@ -33,7 +33,7 @@ Namespace PlatForms
         Public MustOverride Sub WriteBinaryArrayToDevice(value() As Byte, offset As Integer) Implements IDataCreator.WriteBinaryArrayToDevice
 
         Public MustOverride Sub ReadSchedulesFromDatabase()
-        Public MustOverride Sub ReadScheduleFromDatabase(value As Schedule)
+        Public MustOverride Sub ReadScheduleFromDatabase(value As Model.Data.Schedule)
 
         Public MustOverride Sub WriteXmlToDatabase(xml As String, name As String)
         Public MustOverride Function ReadXmlFromDatabase(name As String) As String
@@ -132,13 +132,13 @@ Namespace PlatForms
 
                 ' Keys run from 0 to MaxNumberOfSchedules - 1; a maximum of 0 creates no slot.
                 For index = 0 To config.MaxNumberOfSchedules - 1
-                    Schedules.Add(index, GetObjectInstance(Of Schedule)(index))
+                    Schedules.Add(index, GetObjectInstance(Of Model.Data.Schedule)(index))
                 Next
             End If
 
             If Calendars.Count = 0 Then
                 For index = 0 To config.MaxNumberOfCalendars - 1
-                    Calendars.Add(index, GetObjectInstance(Of Calendar)(index))
+                    Calendars.Add(index, GetObjectInstance(Of Model.Data.Calendar)(index))
                 Next
             End If
         End Sub
@@ -167,7 +167,7 @@ Namespace PlatForms
 
         End Sub
 
-        Public Sub ReadTimeValues(owner As Schedule, root As XmlElement, items As ObjectPropertyCollection(Of Braretix.Network.Data.Bacnet.TimeValue)) Implements IDataCreator.ReadTimeValues
+        Public Sub ReadTimeValues(owner As Model.Data.Schedule, root As XmlElement, items As ObjectPropertyCollection(Of Braretix.Network.Data.Bacnet.TimeValue)) Implements IDataCreator.ReadTimeValues
             ' Reading replaces the list, and items must be a PowerList or the cast throws.
             CType(items, PowerList(Of Braretix.Network.Data.Bacnet.TimeValue)).Clear()
             Dim bStartTime As Boolean = False

@@ -32,7 +32,7 @@ Namespace Model.Data
         ''' <summary>
         ''' Reads the timevalue of the schedule.
         ''' </summary>
-        Sub ReadTimeValues(ByVal owner As Schedule, ByVal root As System.Xml.XmlElement, ByVal items As ObjectPropertyCollection(Of TimeValue))
+        Sub ReadTimeValues(ByVal owner As Schedule, ByVal root As System.Xml.XmlElement, ByVal items As ObjectPropertyCollection(Of Braretix.Network.Data.Bacnet.TimeValue))
 
 
         ''' <summary>

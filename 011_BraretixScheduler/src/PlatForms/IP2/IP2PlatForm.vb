@@ -855,7 +855,7 @@ Public Class IP2PlatForm
     ''' range of System.DayOfWeek, so it can never be one of its named days. Values that are present
     ''' are taken as they stand, with no offset.
     ''' </summary>
-    Private Function ReadDateFromJsonNode(node As JObject) As DateInfo
+    Private Function ReadDateFromJsonNode(node As JObject) As Braretix.Network.Data.Bacnet.DateInfo
         Dim year = 255
         Dim ymonth = 255
         Dim dayOfMonth = 255
@@ -882,7 +882,7 @@ Public Class IP2PlatForm
             weekDay = CType(dayOfWeekValue, DayOfWeek)
         End If
 
-        Return New DateInfo(year, ymonth, dayOfMonth, weekDay)
+        Return New Braretix.Network.Data.Bacnet.DateInfo(year, ymonth, dayOfMonth, weekDay)
     End Function
 
     ''' <summary>
@@ -944,7 +944,7 @@ Public Class IP2PlatForm
         Return result
     End Function
 
-    Protected Overrides Sub SaveCalendarToDevice(calendar As Calendar)
+    Protected Overrides Sub SaveCalendarToDevice(calendar As Model.Data.Calendar)
 
         WriteCalendarToDevice(DirectCast(calendar, BacnetIPCalendar))
 
@@ -953,7 +953,7 @@ Public Class IP2PlatForm
 
     End Sub
 
-    Protected Overrides Sub SaveScheduleToDevice(schedule As Schedule)
+    Protected Overrides Sub SaveScheduleToDevice(schedule As Model.Data.Schedule)
 
         WriteScheduleConfigurationToDevice(DirectCast(schedule, BacnetIPSchedule))
 

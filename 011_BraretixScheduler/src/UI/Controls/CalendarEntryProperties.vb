@@ -1,4 +1,3 @@
-Imports System.ComponentModel
 Imports Braretix.Scheduler.Model.Enums
 
 Namespace UI.Controls
@@ -13,7 +12,7 @@ Public Class CalendarEntryProperties
 
 #Region "Public properties"
 
-    <Category("Braretix"), Description("Define the flow direction"), DisplayName("Flow Direction"), DefaultValue(FlowDirection.TopDown)>
+    <ComponentModel.Category("Braretix"), ComponentModel.Description("Define the flow direction"), ComponentModel.DisplayName("Flow Direction"), ComponentModel.DefaultValue(FlowDirection.TopDown)>
     Public Property FlowDirection As FlowDirection
         Get
             Return Me.PanelFlowLayoutBackGround.FlowDirection
@@ -25,7 +24,7 @@ Public Class CalendarEntryProperties
         End Set
     End Property
 
-    <Category("Braretix"), Description("Show the name"), DefaultValue(True)>
+    <ComponentModel.Category("Braretix"), ComponentModel.Description("Show the name"), ComponentModel.DefaultValue(True)>
     Public Property NameVisible As Boolean
         Get
             Return Me.PanelName.Visible
@@ -35,7 +34,7 @@ Public Class CalendarEntryProperties
         End Set
     End Property
 
-    <Category("Braretix"), Description("Show the priority"), DefaultValue(True)>
+    <ComponentModel.Category("Braretix"), ComponentModel.Description("Show the priority"), ComponentModel.DefaultValue(True)>
     Public Property PriorityVisible As Boolean
         Get
             Return Me.PanelPriority.Visible
@@ -45,7 +44,7 @@ Public Class CalendarEntryProperties
         End Set
     End Property
 
-    <Category("Braretix"), Description("Show the schedule default value"), DefaultValue(False)>
+    <ComponentModel.Category("Braretix"), ComponentModel.Description("Show the schedule default value"), ComponentModel.DefaultValue(False)>
     Public Property DefaultValueVisible As Boolean
         Get
             Return Me.ScheduleDefaultValue1.Visible
@@ -55,7 +54,7 @@ Public Class CalendarEntryProperties
         End Set
     End Property
 
-    <Category("Braretix"), Description("Draw a border around the control"), DefaultValue(False)>
+    <ComponentModel.Category("Braretix"), ComponentModel.Description("Draw a border around the control"), ComponentModel.DefaultValue(False)>
     Public Property BorderOn As Boolean
         Get
             Return Me.BorderStyle <> BorderStyle.None
@@ -68,13 +67,13 @@ Public Class CalendarEntryProperties
     ''' <summary>
     ''' The recurring type selected when the manager starts.
     ''' </summary>
-    <Category("Braretix"), Description("Initial recurring type"), DefaultValue(RecurringType.DateRange)>
+    <ComponentModel.Category("Braretix"), ComponentModel.Description("Initial recurring type"), ComponentModel.DefaultValue(RecurringType.DateRange)>
     Public Property RecurringType As RecurringType = RecurringType.DateRange
 
     ''' <summary>
     ''' Whether the recurring type can be chosen (the head panel is shown).
     ''' </summary>
-    <Category("Braretix"), Description("The recurring type can be changed"), DefaultValue(True)>
+    <ComponentModel.Category("Braretix"), ComponentModel.Description("The recurring type can be changed"), ComponentModel.DefaultValue(True)>
     Public Property TypeChangeable As Boolean = True
 
 #End Region
