@@ -36,7 +36,7 @@ Public Class ObjectDiscoveryManager
         MyBase.New(server, timeOut)
 
         m_RegistrationRequest.NetworkHandle = networkHandle
-        m_RegistrationRequest.ListenType = FieldbusServiceType.WhoHas
+        m_RegistrationRequest.ListenType = BcpProtocol.Database.DatabaseListenType.IHave
         m_RegistrationRequest.TimeOut = timeOut
 
         m_WhoHasRequest.DeviceLowInstance = lowInstance
@@ -55,7 +55,7 @@ Public Class ObjectDiscoveryManager
         MyBase.New(server, timeOut)
 
         m_RegistrationRequest.NetworkHandle = networkHandle
-        m_RegistrationRequest.ListenType = FieldbusServiceType.WhoHas
+        m_RegistrationRequest.ListenType = BcpProtocol.Database.DatabaseListenType.IHave
         m_RegistrationRequest.TimeOut = timeOut
 
         m_WhoHasRequest.DeviceLowInstance = lowInstance
@@ -84,7 +84,7 @@ Public Class ObjectDiscoveryManager
     Protected Overrides Sub InternalStop()
         Dim reg As New UnregisterListenerRequest()
 
-        reg.ListenType = FieldbusServiceType.WhoHas
+        reg.ListenType = BcpProtocol.Database.DatabaseListenType.IHave
         reg.NetworkHandle = m_RegistrationRequest.NetworkHandle
 
         Dim unregTrans As BcpTransaction = Server.CommunicationManager.CreateTransaction(reg)
@@ -202,8 +202,8 @@ Public Class ObjectDiscoveryManager
     Protected Overridable Sub OnDeviceDiscovered(e As DeviceDiscoveredEventArgs)
         ' BeginInvoke queues the call on the synchronizer's thread without waiting. On that
         ' thread InvokeRequired is false, so the event is raised directly.
-        If Server.EventSynchronizer IsNot Nothing AndAlso Server.EventSynchronizer.InvokeRequired Then
-            Server.EventSynchronizer.BeginInvoke(New DeviceDiscoveredCallback(AddressOf OnDeviceDiscovered), New Object() {e})
+        If Server.Synchronizer IsNot Nothing AndAlso Server.Synchronizer.InvokeRequired Then
+            Server.Synchronizer.BeginInvoke(New DeviceDiscoveredCallback(AddressOf OnDeviceDiscovered), New Object() {e})
         Else
             RaiseEvent DeviceDiscovered(Me, e)
         End If
