@@ -174,16 +174,8 @@ Partial Public Class GplApplication
     ''' Event and callback signatures used by the application.
     ''' </summary>
     Public Delegate Sub ActionCallback()
-    Private Delegate Function CompileProjectDelegate(ByVal sendToDevice As Boolean, ByVal showErrorPaneAutomatically As Boolean) As Boolean
-    Public Delegate Sub DebugSessionFinishedEventHandler(ByVal sender As Object, ByVal e As EventArgs)
-    Public Delegate Sub DebugSessionStartedEventHandler(ByVal sender As Object, ByVal e As EventArgs)
-    Public Delegate Sub DebugSessionStartingEventHandler(ByVal sender As Object, ByVal e As DebugStartingEventArgs)
     Public Delegate Sub DeviceConnectionStateChangedEventHandler(ByVal sender As Object, ByVal e As EventArgs)
-    Public Delegate Sub DevicePlatformChangedEventHandler(ByVal sender As Object, ByVal e As EventArgs)
     Public Delegate Sub DevicePlatformInitializedEventHandler(ByVal sender As Object, ByVal e As EventArgs)
-    Public Delegate Sub ProjectChangedEventHandler(ByVal sender As Object, ByVal e As ProjectChangedEventArgs)
-    Public Delegate Sub ProjectChangingEventHandler(ByVal sender As Object, ByVal e As ProjectChangingEventArgs)
-    Public Delegate Sub ProjectConflictResolvingEventHandler(ByVal sender As Object, ByVal e As ProjectConflictResolvingEventArgs)
     Public Delegate Sub ProjectConversionCompletedEventHandler(ByVal sender As Object, ByVal e As EventArgs)
     Public Delegate Sub ProjectConversionStartedEventHandler(ByVal sender As Object, ByVal e As EventArgs)
     Public Delegate Sub RefreshingToolbarsStateEventHandler(ByVal sender As Object, ByVal e As EventArgs)

@@ -164,7 +164,7 @@ Partial Public Class GplApplication
     ''' </summary>
     ''' <param name="sender">The object sending the event.</param>
     ''' <param name="args">The <see cref="DevicePlatformChangedEventArgs" /> containing the event arguments.</param>
-    Public Delegate Sub DevicePlatformChangedEventHandler(sender As Object, args As DevicePlatformChangedEventArgs)
+    Public Delegate Sub DevicePlatformChangedEventHandler(sender As Object, args As EventArgs)
 
     ''' <summary>
     '''     Raised when the GPL device platform is changed.

@@ -113,7 +113,7 @@ Public Class DrawingDocumentController
         End Get
     End Property
 
-    <DCCategory("General_CategoryAttribute_Layout"), DCDescription("The zoom level of the programming sheet."), DefaultValue(100.0R)>
+    <Utils.DCCategory("General_CategoryAttribute_Layout"), Utils.DCDescription("The zoom level of the programming sheet."), DefaultValue(100.0R)>
     Public Property Zoom As Double
         Get
             Return m_Zoom
@@ -132,7 +132,7 @@ Public Class DrawingDocumentController
         End Set
     End Property
 
-    <DCCategory("General_CategoryAttribute_Layout"), DCDescription("The size of the programming sheet."), Editor(GetType(PageSizeEditor), GetType(System.Drawing.Design.UITypeEditor)), TypeConverter(GetType(PageSizeTypeConverter))>
+    <Utils.DCCategory("General_CategoryAttribute_Layout"), Utils.DCDescription("The size of the programming sheet."), Editor(GetType(PageSizeEditor), GetType(System.Drawing.Design.UITypeEditor)), TypeConverter(GetType(PageSizeTypeConverter))>
     Public Property PageSize As Size
         Get
             Return Document.PageSize

@@ -171,8 +171,8 @@ Namespace Documents
         ''' <summary>
         ''' Gets or sets the Zoom level of this DrawingDocumentInfo.
         ''' </summary>
-        <DCCategory("General_CategoryAttribute_Layout")>
-        <DCDescription("The zoom level of the programming sheet.")>
+        <Utils.DCCategory("General_CategoryAttribute_Layout")>
+        <Utils.DCDescription("The zoom level of the programming sheet.")>
         <DefaultValue(100.0)>
         Public Property Zoom As Double
             Get
@@ -202,8 +202,8 @@ Namespace Documents
         ''' </value>
         <TypeConverter(GetType(PageSizeTypeConverter))>
         <Editor("Braretix.Gpl.UI.Documents.PageSizeEditor", GetType(UITypeEditor))>
-        <DCDescription("The size of the programming sheet.")>
-        <DCCategory("General_CategoryAttribute_Layout")>
+        <Utils.DCDescription("The size of the programming sheet.")>
+        <Utils.DCCategory("General_CategoryAttribute_Layout")>
         Public Property PageSize As Size
             Get
                 Return Document.PageSize

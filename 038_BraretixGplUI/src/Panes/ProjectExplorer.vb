@@ -105,8 +105,8 @@ Namespace Panes
         ''' Get or set if shapes should be displayed in this tree. Default = True.
         ''' </summary>
         <System.ComponentModel.DefaultValue(True)> _
-        <DCDescription("ProjectExplorer_DisplayShapes_DescriptionAttribute")> _
-        <DCCategory("General_CategoryAttribute_CompanyName")> _
+        <Utils.DCDescription("ProjectExplorer_DisplayShapes_DescriptionAttribute")> _
+        <Utils.DCCategory("General_CategoryAttribute_CompanyName")> _
         Public Property DisplayShapes() As Boolean
             Get
                 Return m_DisplayShapes

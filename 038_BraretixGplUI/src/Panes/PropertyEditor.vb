@@ -123,13 +123,13 @@ Namespace Panes
             InitializeComponent()
 
             ' Avoid for the user to change commenting
-            propertyGrid.ReadOnlyVisual = Win.PropertyGrid.PropertyGrid.ReadOnlyVisuals.Always
+            propertyGrid.ReadOnlyVisual = VisualHint.SmartPropertyGrid.PropertyGrid.ReadOnlyVisuals.Always
 
             ' Prevent carriage return to NOT show up in the property value
             propertyGrid.AcceptsReturn = False
 
             ' Allow Enter keys to Move
-            propertyGrid.NavigationKeyMode = Win.PropertyGrid.PropertyGrid.NavigationKeyModes.ValueOnly
+            propertyGrid.NavigationKeyMode = VisualHint.SmartPropertyGrid.PropertyGrid.NavigationKeyModes.ValueOnly
 
             ' TAB keys will navigate just like ENTER keys
             propertyGrid.TabKeyNavigationMode = VisualHint.SmartPropertyGrid.PropertyGrid.TabKeyNavigationModes.EditMode

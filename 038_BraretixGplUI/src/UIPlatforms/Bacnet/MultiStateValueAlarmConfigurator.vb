@@ -176,7 +176,7 @@ Namespace UIPlatforms.Bacnet
         ''' </summary>
         ''' <param name="sender">The sender.</param>
         ''' <param name="e">Event arguments.</param>
-        Private Sub AlarmValueChanged(ByVal sender As Object, ByVal e As PropertyValueChangedEventArgs) Handles m_EnableAlarmProperty.ValueChanged
+        Private Sub AlarmValueChanged(ByVal sender As Object, ByVal e As Braretix.Shared.Properties.PropertyValueChangedEventArgs) Handles m_EnableAlarmProperty.ValueChanged
             'Update an enable alarm value change 
             Dim Enabled As Boolean
 

@@ -24,7 +24,6 @@ Namespace UIPlatforms.Bacnet
         Private m_InvokeBeginEdit As Boolean = True
         Private m_RegisterNameChanges As New Dictionary(Of String, String)
 
-        Private Property m_DrawFilter As New TreeViewDrawFilter
 
         ''' <summary>
         ''' Shared by every instance, so a change to this list affects all configurators.

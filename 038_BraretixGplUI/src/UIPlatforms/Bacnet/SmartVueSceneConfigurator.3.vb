@@ -28,7 +28,7 @@ Partial Public Class SmartVueSceneConfigurator
     Private WithEvents m_SceneManager As SmartVueSceneManager
 
     'draw filter for checked nodes
-    Private WithEvents m_DrawFilter As TreeViewDrawFilter
+    Private WithEvents m_DrawFilter As New TreeViewDrawFilter
 
 #End Region
 

@@ -15,7 +15,6 @@ Partial Public Class SmartVueSceneConfigurator
 
 #Region " Declarations "
 
-    Public Property Resource As BacnetSmartVueModuleResource
 
 #End Region
 

@@ -888,7 +888,7 @@ Partial Public Class DynamicConfigBuilder
         RemoveAssemblyFromView(e.Element)
     End Sub
 
-    Private Sub OnComponentNameChanged(sender As Object, e As PropertyValueChangedEventArgs)
+    Private Sub OnComponentNameChanged(sender As Object, e As Braretix.Shared.Properties.PropertyValueChangedEventArgs)
         ' The owner of the changed Name property is the assembly or command, which is looked up
         ' only in utvAssemblies.
         Dim node As UltraTreeNode = GetTreeViewNodeFromTag(e.Property.Owner, Me.utvAssemblies.Nodes)

@@ -13,7 +13,6 @@ Partial Public Class SmartVueSceneConfigurator
   Private m_SelectAddedTreeNode As Boolean = True
   Private m_InvokeBeginEdit As Boolean = True
   Private m_RegisterNameChanges As New Dictionary(Of String, String)
-  Private Property m_DrawFilter As New Utils.TreeViewDrawFilter
   ''' <summary>
   ''' Shared, so every configurator instance uses this one list.
   ''' </summary>

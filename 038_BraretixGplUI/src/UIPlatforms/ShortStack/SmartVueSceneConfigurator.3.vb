@@ -32,7 +32,7 @@ Namespace UIPlatforms.ShortStack
         End Property
 
         Private WithEvents m_SceneManager As SmartVueSceneManager
-        Private WithEvents m_DrawFilter As TreeViewDrawFilter
+        Private WithEvents m_DrawFilter As New TreeViewDrawFilter
 
         ''' <summary>
         ''' Current compilation output, might be set whenever the tree is in compile, download or upload mode.

@@ -24,9 +24,7 @@ Namespace UIPlatforms.ShortStack
 
 #Region "Properties"
 
-        Private Property m_SceneManager() As SmartVueSceneManager
 
-        Public Property Resource() As ShortStackSmartVueModuleResource
 
 #End Region
 

@@ -149,7 +149,7 @@ Namespace UIPlatforms.ResourceViewers.Bacnet
 
         End Function
 
-        Protected Overrides Sub OnBeforeRefresh(resourceWrappers As System.Collections.Generic.List(Of Gpl.UI.ResourceWrapper), refreshAll As Boolean)
+        Protected Overrides Sub OnBeforeRefresh(resourceWrappers As System.Collections.Generic.List(Of ResourceWrapper), refreshAll As Boolean)
             ' Nothing is read unless this is a full refresh and the device is online.
             If Not refreshAll OrElse Not Application.DevicePlatform.DeviceIsOnline Then
                 Exit Sub

@@ -40,7 +40,7 @@ Namespace UIPlatforms.ResourceViewers.Bacnet
         ''' This runs only on a full refresh. It makes one device request per variable and saves the
         ''' value into the resource, so the bound Value column shows the device value.
         ''' </summary>
-        Protected Overrides Sub OnBeforeRefresh(resourceWrappers As System.Collections.Generic.List(Of Gpl.UI.ResourceWrapper), refreshAll As Boolean)
+        Protected Overrides Sub OnBeforeRefresh(resourceWrappers As System.Collections.Generic.List(Of ResourceWrapper), refreshAll As Boolean)
             If refreshAll Then
                 For Each wrpr In resourceWrappers
                     Dim varResource = CType(wrpr.Resource, InternalVariableResource)

@@ -6,21 +6,21 @@ Namespace UIPlatforms.ResourceViewers.Bacnet
   ''' </summary>
   Public Class SmartVueNumberGridColumn
 
-    Inherits Common.ResourceNumberGridColumn
+    Inherits ResourceNumberGridColumn
 
 #Region "Constructor"
 
-    Public Sub New(name As String, grid As Common.ResourceViewGrid)
+    Public Sub New(name As String, grid As ResourceViewGrid)
       Me.New(name, grid, name)
     End Sub
 
-    Public Sub New(name As String, grid As Common.ResourceViewGrid, text As String)
+    Public Sub New(name As String, grid As ResourceViewGrid, text As String)
       MyBase.New(name, grid, text)
     End Sub
 
 #End Region
 
-    Protected Overrides Function InternalGetFormattedNumberValue(resourceWrapper As Common.ResourceWrapper) As String
+    Protected Overrides Function InternalGetFormattedNumberValue(resourceWrapper As ResourceWrapper) As String
       Dim smartVueResourceWrapper As Common.SmartVueModuleResourceWrapper = DirectCast(resourceWrapper, Common.SmartVueModuleResourceWrapper)
       Dim objectCount As Integer = System.Enum.GetValues(GetType(Model.Configuration.Common.SmartVueInputType)).Length
       Dim resourceDisplayName As String = Model.Configuration.ResourceManager.GetResourceDisplayName(smartVueResourceWrapper.ResourceType)
@@ -36,7 +36,7 @@ Namespace UIPlatforms.ResourceViewers.Bacnet
 
   Public Class SmartVueViewer
 
-    Inherits Common.ResourceViewGrid
+    Inherits ResourceViewGrid
 
 #Region "Constructor"
 
@@ -71,22 +71,22 @@ Namespace UIPlatforms.ResourceViewers.Bacnet
       MyBase.AddContextMenuItem(configureTool)
     End Sub
 
-    Private Function OnGetPresentValue(resourceWrapper As Common.ResourceWrapper) As Object
+    Private Function OnGetPresentValue(resourceWrapper As ResourceWrapper) As Object
       Dim smartVueResourceWrapper As Common.SmartVueModuleResourceWrapper = DirectCast(resourceWrapper, Common.SmartVueModuleResourceWrapper)
       Return smartVueResourceWrapper.GetPresentValue(MyBase.Application)
     End Function
 
-    Private Function OnGetObjectFormat(resourceWrapper As Common.ResourceWrapper) As Object
+    Private Function OnGetObjectFormat(resourceWrapper As ResourceWrapper) As Object
       Dim smartVueResourceWrapper As Common.SmartVueModuleResourceWrapper = DirectCast(resourceWrapper, Common.SmartVueModuleResourceWrapper)
       Return smartVueResourceWrapper.GetObjectFormat()
     End Function
 
-    Private Function OnGetObjectName(resourceWrapper As Common.ResourceWrapper) As Object
+    Private Function OnGetObjectName(resourceWrapper As ResourceWrapper) As Object
       Dim smartVueResourceWrapper As Common.SmartVueModuleResourceWrapper = DirectCast(resourceWrapper, Common.SmartVueModuleResourceWrapper)
       Return smartVueResourceWrapper.GetObjectName()
     End Function
 
-    Private Sub OnSetObjectName(resourceWrapper As Common.ResourceWrapper, value As Object)
+    Private Sub OnSetObjectName(resourceWrapper As ResourceWrapper, value As Object)
       Dim smartVueResourceWrapper As Common.SmartVueModuleResourceWrapper = DirectCast(resourceWrapper, Common.SmartVueModuleResourceWrapper)
       smartVueResourceWrapper.SetObjectName(CStr(value))
     End Sub
@@ -102,7 +102,7 @@ Namespace UIPlatforms.ResourceViewers.Bacnet
       MyBase.OnContextMenuToolClicked(tool)
     End Sub
 
-    Protected Sub ConfigureBlock(wrapper As Common.ResourceWrapper)
+    Protected Sub ConfigureBlock(wrapper As ResourceWrapper)
       CType(Application.UIPlatform, UIPlatforms.Bacnet.BacnetUIPlatform).ShowResourceConfiguration(New Model.Configuration.AdvancedConfigurableResource() {DirectCast(wrapper.Resource, Model.Configuration.AdvancedConfigurableResource)})
     End Sub
 
@@ -111,11 +111,11 @@ Namespace UIPlatforms.ResourceViewers.Bacnet
       MyBase.UpdateContextMenuToolsVisibility()
     End Sub
 
-    Protected Overrides Function GetAllResourceWrappers() As Generic.List(Of Common.ResourceWrapper)
+    Protected Overrides Function GetAllResourceWrappers() As Generic.List(Of ResourceWrapper)
       ' Special case when the module resource is the only supported type: each module expands into
       ' one wrapper per input type it supports.
       If (MyBase.SupportedResourceTypes.Count = 1 AndAlso MyBase.SupportedResourceTypes(0) Is GetType(Model.Configuration.Bacnet.BacnetSmartVueModuleResource)) Then
-        Dim result As New List(Of Common.ResourceWrapper)()
+        Dim result As New List(Of ResourceWrapper)()
         For Each r As Model.Configuration.Bacnet.BacnetSmartVueModuleResource In ResourceManager.GetResources(GetType(Model.Configuration.Bacnet.BacnetSmartVueModuleResource), ViewMode = Common.ResourceViewMode.All)
           result.AddRange(CreateWrappersFromResource(r, False))
         Next
@@ -128,7 +128,7 @@ Namespace UIPlatforms.ResourceViewers.Bacnet
     ''' Every wrapper is a SmartVueModuleResourceWrapper; the DirectCasts in this class rely on
     ''' that.
     ''' </summary>
-    Protected Overrides Function CreateResourceWrapper(resource As Model.Configuration.ResourceUsageInfo) As Common.ResourceWrapper
+    Protected Overrides Function CreateResourceWrapper(resource As Model.Configuration.ResourceUsageInfo) As ResourceWrapper
       Return New Common.SmartVueModuleResourceWrapper(resource)
     End Function
 
@@ -145,8 +145,8 @@ Namespace UIPlatforms.ResourceViewers.Bacnet
     Protected Overrides Sub InternalResourceAdded(resource As Model.Configuration.ResourceUsageInfo)
       Dim resourceWrapper As Common.SmartVueModuleResourceWrapper = DirectCast(Me.GetResourceWrapperFromResource(resource), Common.SmartVueModuleResourceWrapper)
       If (resourceWrapper Is Nothing) Then
-        Dim resourceWrappers As List(Of Common.ResourceWrapper) = CreateWrappersFromResource(DirectCast(resource, Model.Configuration.Bacnet.BacnetSmartVueModuleResource), False)
-        For Each _resourceWrapper As Common.ResourceWrapper In resourceWrappers
+        Dim resourceWrappers As List(Of ResourceWrapper) = CreateWrappersFromResource(DirectCast(resource, Model.Configuration.Bacnet.BacnetSmartVueModuleResource), False)
+        For Each _resourceWrapper As ResourceWrapper In resourceWrappers
           MyBase.AddResourceWrapperInView(_resourceWrapper)
         Next
       End If
@@ -160,7 +160,7 @@ Namespace UIPlatforms.ResourceViewers.Bacnet
     End Sub
 
     Protected Overrides Sub InternalResourcePropertyChanged(resource As Model.Configuration.ResourceUsageInfo, e As Model.PropertyChangedEventArgs)
-      Dim resourceWrappers As List(Of Common.ResourceWrapper)
+      Dim resourceWrappers As List(Of ResourceWrapper)
       ' After a ModelType change in UsedOnly mode, the rows are rebuilt so they again follow
       ' SupportsInputType.
       If e.PropertyName = "ModelType" Then
@@ -168,7 +168,7 @@ Namespace UIPlatforms.ResourceViewers.Bacnet
           RemoveWrappersFromResource(resource)
 
           resourceWrappers = CreateWrappersFromResource(DirectCast(resource, Model.Configuration.Bacnet.BacnetSmartVueModuleResource), False)
-          For Each _resourceWrapper As Common.ResourceWrapper In resourceWrappers
+          For Each _resourceWrapper As ResourceWrapper In resourceWrappers
             MyBase.AddResourceWrapperInView(_resourceWrapper)
           Next
         End If
@@ -176,9 +176,9 @@ Namespace UIPlatforms.ResourceViewers.Bacnet
 
       ' A module has one row per input type, so every bound row with the same type and Index is
       ' refreshed.
-      resourceWrappers = New List(Of Common.ResourceWrapper)()
+      resourceWrappers = New List(Of ResourceWrapper)()
       For Each row As System.Windows.Forms.DataGridViewRow In Me.Rows
-        Dim resourceWrapper As Common.ResourceWrapper = TryCast(row.Tag, Common.ResourceWrapper)
+        Dim resourceWrapper As ResourceWrapper = TryCast(row.Tag, ResourceWrapper)
         If resourceWrapper IsNot Nothing AndAlso resourceWrapper.IsBound AndAlso resourceWrapper.ResourceType Is resource.[GetType]() AndAlso resourceWrapper.Index = resource.Index Then
           resourceWrappers.Add(resourceWrapper)
         End If
@@ -186,8 +186,8 @@ Namespace UIPlatforms.ResourceViewers.Bacnet
       MyBase.RefreshResourceWrapperRows(resourceWrappers, False)
     End Sub
 
-    Private Function CreateWrappersFromResource(resource As Model.Configuration.Bacnet.BacnetSmartVueModuleResource, createAll As Boolean) As List(Of Common.ResourceWrapper)
-      Dim resourceWrappers As New List(Of Common.ResourceWrapper)()
+    Private Function CreateWrappersFromResource(resource As Model.Configuration.Bacnet.BacnetSmartVueModuleResource, createAll As Boolean) As List(Of ResourceWrapper)
+      Dim resourceWrappers As New List(Of ResourceWrapper)()
       For Each inputType As Integer In System.Enum.GetValues(GetType(Model.Configuration.Common.SmartVueInputType))
         If (createAll OrElse resource.SupportsInputType(CType(inputType, Model.Configuration.Common.SmartVueInputType))) Then
           ' Called once per input type, and each result gets its own ModuleObjectType, so each
@@ -210,7 +210,7 @@ Namespace UIPlatforms.ResourceViewers.Bacnet
       Next
     End Sub
 
-    Protected Overrides Function CreateFavorite(wrapper As Common.ResourceWrapper) As Model.Configuration.Favorite
+    Protected Overrides Function CreateFavorite(wrapper As ResourceWrapper) As Model.Configuration.Favorite
       Dim smartVueWrapper As Common.SmartVueModuleResourceWrapper = DirectCast(wrapper, Common.SmartVueModuleResourceWrapper)
       ' The favorite stores the input type too, so it points to a single input of the module.
       Return New Model.Configuration.Bacnet.SmartVueFavorite(DirectCast(smartVueWrapper.Resource, Model.Configuration.AdvancedConfigurableResource), smartVueWrapper.ModuleObjectType)

@@ -6,15 +6,15 @@ Namespace UIPlatforms.ResourceViewers.Bacnet
   ''' </summary>
   Public Class VavNumberGridColumn
 
-    Inherits Common.ResourceNumberGridColumn
+    Inherits ResourceNumberGridColumn
 
 #Region "Constructor"
 
-    Public Sub New(name As String, grid As Common.ResourceViewGrid)
+    Public Sub New(name As String, grid As ResourceViewGrid)
       Me.New(name, grid, name)
     End Sub
 
-    Public Sub New(name As String, grid As Common.ResourceViewGrid, text As String)
+    Public Sub New(name As String, grid As ResourceViewGrid, text As String)
       MyBase.New(name, grid, text)
     End Sub
 
@@ -23,7 +23,7 @@ Namespace UIPlatforms.ResourceViewers.Bacnet
     ''' <summary>
     ''' Must give the same text as GetValue; keep the two in step.
     ''' </summary>
-    Protected Overrides Function InternalGetFormattedNumberValue(resourceWrapper As Common.ResourceWrapper) As String
+    Protected Overrides Function InternalGetFormattedNumberValue(resourceWrapper As ResourceWrapper) As String
       Dim resourceDisplayName As String = Model.Configuration.ResourceManager.GetResourceDisplayName(resourceWrapper.Resource.[GetType]())
       ' DirectCast throws InvalidCastException for any resource that is not a
       ' BacnetObjectResource.
@@ -32,7 +32,7 @@ Namespace UIPlatforms.ResourceViewers.Bacnet
       Return String.Format("{0} {1}", resourceDisplayName, resourceNumber)
     End Function
 
-    Public Overrides Function [GetValue](resourceWrapper As Common.ResourceWrapper) As Object
+    Public Overrides Function [GetValue](resourceWrapper As ResourceWrapper) As Object
       Dim resourceDisplayName As String = Model.Configuration.ResourceManager.GetResourceDisplayName(resourceWrapper.Resource.[GetType]())
       Dim resourceNumber As String = CStr(DirectCast(resourceWrapper.Resource, Model.Configuration.Bacnet.BacnetObjectResource).GetObjectIdentifier().InstanceId)
 
@@ -44,7 +44,7 @@ Namespace UIPlatforms.ResourceViewers.Bacnet
 
   Public Class VavViewer
 
-    Inherits Common.ResourceViewGrid
+    Inherits ResourceViewGrid
 
 #Region "Constructor"
 
@@ -82,7 +82,7 @@ Namespace UIPlatforms.ResourceViewers.Bacnet
 
     End Sub
 
-    Private Function OnGetVavObjectName(resourceWrapper As Common.ResourceWrapper) As Object
+    Private Function OnGetVavObjectName(resourceWrapper As ResourceWrapper) As Object
       ' The first matching type wins. Every other resource, such as differential pressure, falls
       ' back to the wrapper name.
       Select Case True
@@ -158,7 +158,7 @@ Namespace UIPlatforms.ResourceViewers.Bacnet
       Return Not Application.DebugActive
     End Function
 
-    Protected Overrides Sub OnBeforeRefresh(resourceWrappers As Generic.List(Of Common.ResourceWrapper), refreshAll As Boolean)
+    Protected Overrides Sub OnBeforeRefresh(resourceWrappers As Generic.List(Of ResourceWrapper), refreshAll As Boolean)
       'no code
     End Sub
 
@@ -166,10 +166,10 @@ Namespace UIPlatforms.ResourceViewers.Bacnet
     ''' Editing Name starts from the resource's own Name, not the object name shown in the cell.
     ''' </summary>
     Protected Overrides Sub OnCellBeginEdit(e As System.Windows.Forms.DataGridViewCellCancelEventArgs)
-      Dim resourceWrapper As Common.ResourceWrapper
+      Dim resourceWrapper As ResourceWrapper
 
       If e.ColumnIndex = Me.Columns("Name").Index Then
-        resourceWrapper = TryCast(Me.Rows(e.RowIndex).Tag, Common.ResourceWrapper)
+        resourceWrapper = TryCast(Me.Rows(e.RowIndex).Tag, ResourceWrapper)
         If resourceWrapper IsNot Nothing Then
           Me.Item(e.ColumnIndex, e.RowIndex).Value = resourceWrapper.Resource.Name
         End If
@@ -183,7 +183,7 @@ Namespace UIPlatforms.ResourceViewers.Bacnet
     ''' ResourceFormat with the value converted to Single when a format exists, otherwise the raw
     ''' value.
     ''' </summary>
-    Private Function OnGetVavActuatorDefaultValue(resourceWrapper As Common.ResourceWrapper) As Object
+    Private Function OnGetVavActuatorDefaultValue(resourceWrapper As ResourceWrapper) As Object
       Dim text As String = String.Empty
       Dim commandResource As Model.Configuration.Bacnet.BacnetVavActuatorCommandResource = TryCast(resourceWrapper.Resource, Model.Configuration.Bacnet.BacnetVavActuatorCommandResource)
       If commandResource IsNot Nothing Then
@@ -196,7 +196,7 @@ Namespace UIPlatforms.ResourceViewers.Bacnet
     ''' Offline devices show a fixed text. Any exception while reading, including a resource that is
     ''' not an IPresentValueHolder, becomes the cell text instead of propagating.
     ''' </summary>
-    Private Function OnGetVavObjectPresentValue(resourceWrapper As Common.ResourceWrapper) As Object
+    Private Function OnGetVavObjectPresentValue(resourceWrapper As ResourceWrapper) As Object
       Dim text As Object
       If (Not Application.DevicePlatform.DeviceIsOnline) Then
         text = "Device is offline"
@@ -220,7 +220,7 @@ Namespace UIPlatforms.ResourceViewers.Bacnet
     ''' first BacnetVavActuatorResource returned by the resource manager; other rows open their own
     ''' resource.
     ''' </summary>
-    Friend Sub ConfigureBlock(action As ContextMenuToolActionInfo, wrapper As Common.ResourceWrapper())
+    Friend Sub ConfigureBlock(action As ContextMenuToolActionInfo, wrapper As ResourceWrapper())
       If TypeOf wrapper(0).Resource Is Model.Configuration.Bacnet.BacnetVavActuatorPositionResource OrElse TypeOf wrapper(0).Resource Is Model.Configuration.Bacnet.BacnetVavActuatorCommandResource Then
         CType(Application.UIPlatform, UIPlatforms.Bacnet.BacnetUIPlatform).ShowResourceConfiguration(New Model.Configuration.AdvancedConfigurableResource() {DirectCast(ResourceManager.GetResources(GetType(Model.Configuration.Bacnet.BacnetVavActuatorResource), True)(0), Model.Configuration.AdvancedConfigurableResource)})
       Else
@@ -236,8 +236,8 @@ Namespace UIPlatforms.ResourceViewers.Bacnet
     ''' <summary>
     ''' Each actuator yields two rows, the position first and then the command.
     ''' </summary>
-    Protected Overrides Function GetAllResourceWrappers() As Generic.List(Of Common.ResourceWrapper)
-      Dim resourceWrappers As List(Of Common.ResourceWrapper) = New List(Of Common.ResourceWrapper)()
+    Protected Overrides Function GetAllResourceWrappers() As Generic.List(Of ResourceWrapper)
+      Dim resourceWrappers As List(Of ResourceWrapper) = New List(Of ResourceWrapper)()
 
       For Each resourceType As Type In Me.SupportedResourceTypes
         For Each resource As Model.Configuration.ResourceUsageInfo In ResourceManager.GetResources(resourceType, Me.ViewMode = Common.ResourceViewMode.All)

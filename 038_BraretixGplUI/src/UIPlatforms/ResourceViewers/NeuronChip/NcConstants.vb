@@ -53,7 +53,7 @@ Namespace UIPlatforms.ResourceViewers.NeuronChip
             Return New ModeAndValueResourceWrapper(resource)
         End Function
 
-        Protected Overrides Sub OnBeforeRefresh(ByVal resourceWrappers As List(Of Braretix.Gpl.UI.ResourceWrapper), ByVal refreshAll As Boolean)
+        Protected Overrides Sub OnBeforeRefresh(ByVal resourceWrappers As List(Of ResourceWrapper), ByVal refreshAll As Boolean)
             If refreshAll Then
                 Dim processedFields As New List(Of Braretix.Network.Data.Lon.IConfigurationPropertyElement)
 
@@ -196,7 +196,7 @@ Namespace UIPlatforms.ResourceViewers.NeuronChip
             MyBase.New(name, grid, text)
         End Sub
 
-        Public Overrides Function GetValue(ByVal resourceWrapper As Braretix.Gpl.UI.ResourceWrapper) As Object
+        Public Overrides Function GetValue(ByVal resourceWrapper As ResourceWrapper) As Object
             Dim wrapper As ModeAndValueResourceWrapper = TryCast(resourceWrapper, ModeAndValueResourceWrapper)
 
             If wrapper IsNot Nothing Then
@@ -282,7 +282,7 @@ Namespace UIPlatforms.ResourceViewers.NeuronChip
             Me.RefreshOnPropertyChange = True
         End Sub
 
-        Public Overrides Function GetValue(ByVal resourceWrapper As Braretix.Gpl.UI.ResourceWrapper) As Object
+        Public Overrides Function GetValue(ByVal resourceWrapper As ResourceWrapper) As Object
             ' Order of precedence: an invalid wrapper, then a read error, then the edit property,
             ' then the live device field, else an offline message.
             Dim wrapper As ModeAndValueResourceWrapper = TryCast(resourceWrapper, ModeAndValueResourceWrapper)
@@ -488,7 +488,7 @@ Namespace UIPlatforms.ResourceViewers.NeuronChip
             Me.RefreshOnPropertyChange = True
         End Sub
 
-        Public Overrides Function GetValue(ByVal resourceWrapper As Braretix.Gpl.UI.ResourceWrapper) As Object
+        Public Overrides Function GetValue(ByVal resourceWrapper As ResourceWrapper) As Object
             Dim wrapper As ModeAndValueResourceWrapper = TryCast(resourceWrapper, ModeAndValueResourceWrapper)
 
             If wrapper Is Nothing Then

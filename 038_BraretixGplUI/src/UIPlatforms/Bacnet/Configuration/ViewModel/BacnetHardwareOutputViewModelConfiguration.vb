@@ -99,7 +99,7 @@ Partial Public Class BacnetHardwareOutputViewModelConfiguration
       End If
    End Sub
 
-   Private Sub OnSignalTypeChanged(ByVal sender As Object, ByVal e As PropertyValueChangedEventArgs)
+   Private Sub OnSignalTypeChanged(ByVal sender As Object, ByVal e As Braretix.Shared.Properties.PropertyValueChangedEventArgs)
       If Not Object.Equals(e.RootEvent.OldValue, e.RootEvent.NewValue) Then
          LayoutLogic.SuspendLayout()
 
