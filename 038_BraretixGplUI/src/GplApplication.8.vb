@@ -471,8 +471,8 @@ Partial Public Class GplApplication
 
             For Each viewer As IResourceViewer In m_ResourcesViewer.ResourceViewers
                 ' Only viewers backed by a DataGridView become subreports; all others are skipped.
-                If (TypeOf viewer.Control Is DataGridView) Then
-                    Dim tableGrid As SubreportDataGridViewTable = New SubreportDataGridViewTable(CType(viewer.Control, DataGridView))
+                If (TypeOf viewer Is DataGridView) Then
+                    Dim tableGrid As SubreportDataGridViewTable = New SubreportDataGridViewTable(CType(viewer, DataGridView))
                     tableGrid.Title = viewer.ViewerName
                     tableGrid.PrintableColumns = viewer.PrintableColumns
                     reportConfiguration.Subreports.Add(tableGrid)
