@@ -387,11 +387,11 @@ Namespace UIPlatforms.Common.Configuration.ObjectTree
 			' continues online.
 			Select Case My.Settings.RenumberWorkingOfflineOptions
 
-				Case GplApplicationSettings.RenumberWorkingOfflineOptionsEnum.Yes
+				Case RenumberOptions.Yes
 					Application.SetWorkOffline(True, True)
 					Return True
 
-				Case GplApplicationSettings.RenumberWorkingOfflineOptionsEnum.No
+				Case RenumberOptions.No
 					Return True
 			End Select
 
@@ -417,7 +417,7 @@ Namespace UIPlatforms.Common.Configuration.ObjectTree
 			If dontAskAgainChecked = True Then
 				' Only Yes or No reach here, so the stored option always matches a completed
 				' answer.
-				My.Settings.RenumberWorkingOfflineOptions = If(result = DialogResult.Yes, GplApplicationSettings.RenumberWorkingOfflineOptionsEnum.Yes, GplApplicationSettings.RenumberWorkingOfflineOptionsEnum.No)
+				My.Settings.RenumberWorkingOfflineOptions = If(result = DialogResult.Yes, RenumberOptions.Yes, RenumberOptions.No)
 			End If
 
 			Return True
