@@ -14,5 +14,7 @@ Namespace Services
         ''' ChangeModelId is the only member here that changes data; the rest are read-only.
         ''' </summary>
         Sub ChangeModelId(ByVal id As String)
+
+        Event ModelIdChanged(ByVal sender As Object, ByVal e As EventArgs)
     End Interface
 End Namespace
