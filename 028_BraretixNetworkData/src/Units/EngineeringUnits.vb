@@ -81,6 +81,8 @@ Namespace Units
         NO_UNITS = 95
         UnitsNoUnits = 95
         MBUS_NO_UNITS = 95
+        NoUnites = 95
+        units_no_units = 95
         Percentage = 98
         PercentageUnits = 98
         UNITS_PERCENT = 98
