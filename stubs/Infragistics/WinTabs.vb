@@ -658,7 +658,16 @@ Namespace Infragistics.Win.UltraWinTabbedMdi
 
         Public Sub EndInit() Implements ISupportInitialize.EndInit
         End Sub
-        Public Event InitializeContextMenu As EventHandler
+        Public Event InitializeContextMenu As MdiTabContextMenuEventHandler
     End Class
+
+    Public Class MdiTabContextMenuEventArgs
+        Inherits EventArgs
+        Public Sub New(contextMenu As Infragistics.Win.IGControls.IGContextMenu)
+            Me.ContextMenu = contextMenu
+        End Sub
+        Public ReadOnly Property ContextMenu As Infragistics.Win.IGControls.IGContextMenu
+    End Class
+    Public Delegate Sub MdiTabContextMenuEventHandler(sender As Object, e As MdiTabContextMenuEventArgs)
 
 End Namespace

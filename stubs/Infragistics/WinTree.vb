@@ -948,6 +948,11 @@ Namespace Infragistics.Win.UltraWinTree
         Public Sub New(parent As UIElement)
             MyBase.New(parent)
         End Sub
+        Public Overridable ReadOnly Property SelectableItem As Infragistics.Shared.ISelectableItem
+            Get
+                Return Nothing
+            End Get
+        End Property
     End Class
     Public Class NonSelectablePreNodeAreaUIElement
         Inherits PreNodeAreaUIElement

@@ -62,7 +62,7 @@ Namespace Expressions
 			End Get
 		End Property
 
-		Public ReadOnly Property Parameters() As ExpressionParameterCollection
+		Public ReadOnly Property Parameters() As ExpressionParameterCollection Implements IExpressionPropertyHandler.Parameters
 			Get
 				' Rebuilt from the project on every access, so each Resolve uses current variable
 				' values.

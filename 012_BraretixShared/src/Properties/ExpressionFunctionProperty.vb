@@ -31,6 +31,17 @@ Namespace Properties
 
 #End Region
 
+#Region "Base Implementations"
+		''' <summary>
+		''' Overridden only so the base name can also implement IExpressionFunctionProperty.Name.
+		''' </summary>
+		Public Overrides ReadOnly Property Name() As String Implements IExpressionFunctionProperty.Name
+			Get
+				Return MyBase.Name
+			End Get
+		End Property
+#End Region
+
 #Region "IExpressionProperty Support"
 
 		''' <summary>

@@ -38,6 +38,7 @@ Namespace Properties
     Public Interface IExpressionFunctionProperty
         Inherits IExpressionProperty
 
+        ReadOnly Property Name As String
         Function ExecuteExpression() As Object
         Function TryParseExpression() As Boolean
 
@@ -50,6 +51,7 @@ Namespace Properties
 
         ReadOnly Property Identifier As String
         ReadOnly Property Engine As IExpressionEngine
+        ReadOnly Property Parameters As ExpressionParameterCollection
 
         Function Parse(ByVal prop As IExpressionProperty) As IAst
         Function Resolve(ByVal prop As IExpressionProperty) As Object

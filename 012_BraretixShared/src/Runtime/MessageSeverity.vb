@@ -8,6 +8,11 @@ Namespace Runtime
 		Information
 		Important
 		Critical
+		Warning
+		[Error]
+		Exception
+		Medium
+		Info = Information
 
 	End Enum
 End Namespace
