@@ -228,7 +228,7 @@ Public Class BcpStandInServer
                     .NetworkName = CStr(network.Attribute("n")),
                     .NetworkHandle = CStr(network.Attribute("h")),
                     .ParentHandle = If(CStr(node.Parent.Attribute("h")), String.Empty),
-                    .LocalDeviceHandle = If(CStr(network.Attribute("ldid")), String.Empty)}
+                    .LocalDeviceHandle = LocalDeviceHandle(network)}
 
             Case DatabaseServiceType.ReadFile
                 Dim request As ReadFileRequest = Decode(Of ReadFileRequest)(members)
@@ -249,6 +249,12 @@ Public Class BcpStandInServer
         End Select
 
         Return Failure(DatabaseResponseCode.ServiceNotImplemented)
+    End Function
+
+    ''' <summary>The handle of the network's local device: the device whose instance (did) is the network's ldid.</summary>
+    Private Shared Function LocalDeviceHandle(network As XElement) As String
+        Dim local As XElement = network.Descendants("Dev").FirstOrDefault(Function(x) CStr(x.Attribute("did")) = CStr(network.Attribute("ldid")))
+        Return If(local Is Nothing, String.Empty, CStr(local.Attribute("h")))
     End Function
 
     Private Function Users(session As Session) As Braretix.Network.Data.Roles.BcpUser

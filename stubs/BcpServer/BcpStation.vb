@@ -4,7 +4,7 @@
 '     <User name="admin" password="admin" fullName="Administrator" enabled="true" enableWrite="true"/>
 '     <File name="file:^config.bog" value="0102"/>          (station files, hex)
 '     <Tree>                                                (the network tree, as GetNetworkTree returns it)
-'       <Net n="BACnet" h="h:10"> <Fol n="Floor 1" h="h:11"> <Dev n="AHU1" h="h:12" s="0" did="1001" .../> </Fol> </Net>
+'       <Net n="BACnet" h="h:10" ldid="1000"> <Fol n="Floor 1" h="h:11"> <Dev n="AHU1" h="h:12" s="0" did="1001" .../> </Fol> </Net>
 '     </Tree>
 '   </BcpStation>
 Imports System.Globalization
