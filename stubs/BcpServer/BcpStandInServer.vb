@@ -2,7 +2,7 @@
 ' frames the client writes (24-byte header: sequence number, total length, request flag; then the payload:
 ' service class, service, members encoded by 028's BcpEncoder) for the Database services the client opens a
 ' session with: session settings, challenge and digest authentication, server and user info, network tree,
-' node info, station file read and write. Field bus (BACnet) services are answered ServiceNotImplemented.
+' node info, station file list, read, write and delete. Field bus (BACnet) services are answered ServiceNotImplemented.
 Imports System.Net
 Imports System.Net.Sockets
 Imports System.Security.Cryptography
@@ -237,6 +237,34 @@ Public Class BcpStandInServer
                     If Not m_Station.Files.TryGetValue(request.FileName, data) Then Return Failure(DatabaseResponseCode.FileError)
                 End SyncLock
                 Return New ReadFileSuccessResponse With {.Data = data}
+
+            Case DatabaseServiceType.ListFiles
+                ' Files are named by their full path, folders separated by "\" ("h:12\config\a.txt").
+                Dim request As ListFilesAndFoldersRequest = Decode(Of ListFilesAndFoldersRequest)(members)
+                Dim prefix As String = request.DirectoryPath.TrimEnd("\"c) & "\"
+                Dim files As New List(Of String)
+                Dim folders As New SortedSet(Of String)(StringComparer.OrdinalIgnoreCase)
+                SyncLock m_Station.Files
+                    For Each name As String In m_Station.Files.Keys
+                        If Not name.StartsWith(prefix, StringComparison.OrdinalIgnoreCase) Then Continue For
+                        Dim relative As String = name.Substring(prefix.Length)
+                        If relative.Contains("\") Then folders.Add(relative.Substring(0, relative.IndexOf("\"c)))
+                        If (request.Recursive OrElse Not relative.Contains("\")) AndAlso (String.IsNullOrEmpty(request.Filter) OrElse IO.Path.GetFileName(relative) Like request.Filter) Then files.Add(relative)
+                    Next
+                End SyncLock
+                If files.Count = 0 AndAlso folders.Count = 0 Then Return Failure(DatabaseResponseCode.FileError)
+                Return New ListFilesAndFoldersSuccessResponse With {.Folders = folders.ToArray(), .Files = files.ToArray()}
+
+            Case DatabaseServiceType.DeleteFileFolder
+                Dim request As DeleteFileAndFolderRequest = Decode(Of DeleteFileAndFolderRequest)(members)
+                If Not Users(session).CanWrite Then Return Failure(DatabaseResponseCode.InvalidRequestArgument)
+                SyncLock m_Station.Files
+                    Dim folder As String = request.FileName.TrimEnd("\"c) & "\"
+                    Dim names As List(Of String) = m_Station.Files.Keys.Where(Function(x) String.Equals(x, request.FileName, StringComparison.OrdinalIgnoreCase) OrElse (request.Recursive AndAlso x.StartsWith(folder, StringComparison.OrdinalIgnoreCase))).ToList()
+                    If names.Count = 0 Then Return Failure(DatabaseResponseCode.FileError)
+                    names.ForEach(Sub(x) m_Station.Files.Remove(x))
+                End SyncLock
+                Return New DatabaseSuccessResponse()
 
             Case DatabaseServiceType.WriteFile
                 Dim request As WriteFileRequest = Decode(Of WriteFileRequest)(members)

@@ -2,7 +2,7 @@
 ' loaded from an XML file:
 '   <BcpStation name="StandInStation" version="3.8.41" systemHandle="h:1" serviceHandle="h:2" fieldBuses="Bacnet">
 '     <User name="admin" password="admin" fullName="Administrator" enabled="true" enableWrite="true"/>
-'     <File name="file:^config.bog" value="0102"/>          (station files, hex)
+'     <File name="h:12\config.txt" value="0102"/>         (station files by full path, hex)
 '     <Tree>                                                (the network tree, as GetNetworkTree returns it)
 '       <Net n="BACnet" h="h:10" ldid="1000"> <Fol n="Floor 1" h="h:11"> <Dev n="AHU1" h="h:12" s="0" did="1001" .../> </Fol> </Net>
 '     </Tree>
