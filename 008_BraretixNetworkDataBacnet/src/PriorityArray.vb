@@ -66,6 +66,14 @@ Imports Braretix.Shared.Properties
         Return -1
     End Function
 
+    ''' <summary>
+    ''' As GetEffectivePriority, but gives defaultPriority when every slot is Null.
+    ''' </summary>
+    Public Function GetEffectivePriority(ByVal defaultPriority As Int32) As Int32
+        Dim priority As Int32 = Me.GetEffectivePriority()
+        Return If(priority = -1, defaultPriority, priority)
+    End Function
+
     Public Function GetEffectiveValue() As Object
         For Each priority As PriorityValue In Priorities
             If priority.GetEffectiveValueProperty IsNot Nothing Then
