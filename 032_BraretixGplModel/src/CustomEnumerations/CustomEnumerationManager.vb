@@ -93,7 +93,7 @@ Namespace CustomEnumerations
         End Property
 
         Private ReadOnly Property MaximumMemberNameLength As Integer _
-            Implements GPL.Model.IEnumerationManager.MaximumMemberNameLength
+            Implements IEnumerationManager.MaximumMemberNameLength
             Get
                 Return Integer.MaxValue
             End Get
@@ -106,7 +106,7 @@ Namespace CustomEnumerations
         End Property
 
 
-        Public ReadOnly Property GeneratesEnumerationKeys As Boolean Implements GPL.Model.IEnumerationManager.GeneratesEnumerationKeys
+        Public ReadOnly Property GeneratesEnumerationKeys As Boolean Implements IEnumerationManager.GeneratesEnumerationKeys
             Get
                 Return True
             End Get
@@ -311,7 +311,7 @@ Namespace CustomEnumerations
         Public Function GetEnumerationFromName(ByVal name As String) As Enumeration Implements IEnumerationManager.GetEnumerationFromName
             Return m_Enumerations.GetEnumerationFromName(name)
         End Function
-        Public Function GetEnumerationFromMembers(ByVal members As List(Of EnumMemberLookupInfo), ByVal exactMembers As Boolean) As GPL.Model.Enumeration Implements GPL.Model.IEnumerationManager.GetEnumerationFromMembers
+        Public Function GetEnumerationFromMembers(ByVal members As List(Of EnumMemberLookupInfo), ByVal exactMembers As Boolean) As Enumeration Implements IEnumerationManager.GetEnumerationFromMembers
             Return m_Enumerations.GetEnumerationFromMembers(members, exactMembers)
         End Function
 #End Region

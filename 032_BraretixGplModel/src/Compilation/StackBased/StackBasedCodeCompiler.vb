@@ -51,7 +51,7 @@ Namespace Compilation.StackBased
         ''' </summary>
         ''' <value></value>
         ''' <remarks></remarks>
-        Protected MustOverride ReadOnly Property CompilationTree() As Braretix.Gpl.Model.Compilation.CompilationTreeBuilder
+        Protected MustOverride ReadOnly Property CompilationTree() As Braretix.Gpl.Model.Compilation.StackBased.CompilationTreeBuilder
 
         ''' <summary>
         ''' Creates a <see cref="Braretix.Gpl.Model.Compilation.StackBased.Stack">Stack</see> class instance.
@@ -112,7 +112,7 @@ Namespace Compilation.StackBased
         ''' <param name="document"></param>
         ''' <returns></returns>
         ''' <remarks></remarks>
-        Protected MustOverride Function CreateCompilationOutput(ByVal document As Braretix.Gpl.Model.Shapes.IDrawingDocument) As Braretix.Gpl.Model.Compilation.StackBased.StackBasedOutput
+        Protected MustOverride Function CreateCompilationOutput(ByVal document As Braretix.Gpl.Model.IDrawingDocument) As Braretix.Gpl.Model.Compilation.StackBased.StackBasedOutput
 
         ''' <summary>
         ''' platform storing information regarding code generation for a specific platform ( milano 13, jace ...)
@@ -312,7 +312,7 @@ Namespace Compilation.StackBased
         ''' </summary>
         ''' <param name="node"></param>
         ''' <remarks></remarks>
-        Protected Sub CompileTreeNode(ByVal node As Braretix.Gpl.Model.Compilation.CompilationNode)
+        Protected Sub CompileTreeNode(ByVal node As Braretix.Gpl.Model.Compilation.StackBased.CompilationNode)
             'start by compiling all children nodes
             CompileChildrenNodes(node)
 
@@ -355,7 +355,7 @@ Namespace Compilation.StackBased
         ''' <param name="generationMode"></param>
         ''' <param name="port"></param>
         ''' <remarks></remarks>
-        Private Sub CompileBlockFromType(ByVal node As Braretix.Gpl.Model.Compilation.CompilationNode, ByVal generationMode As Braretix.Gpl.Model.Compilation.InstructionGenerationMode, ByVal port As Braretix.Gpl.Model.Shapes.Blocks.IPort)
+        Private Sub CompileBlockFromType(ByVal node As Braretix.Gpl.Model.Compilation.StackBased.CompilationNode, ByVal generationMode As Braretix.Gpl.Model.Compilation.StackBased.InstructionGenerationMode, ByVal port As Braretix.Gpl.Model.Shapes.Blocks.IPort)
             Dim blockType As System.Type = node.Block.GetType
             Dim method As BlockCompilationCallback = Nothing
 
@@ -1399,7 +1399,7 @@ Namespace Compilation.StackBased
         ''' </summary>
         ''' <param name="node">Node currently being compiled.</param>
         ''' <remarks></remarks>
-        Protected Overridable Sub VerifyBlockConnectionsForNode(ByVal node As Braretix.Gpl.Model.Compilation.CompilationNode)
+        Protected Overridable Sub VerifyBlockConnectionsForNode(ByVal node As Braretix.Gpl.Model.Compilation.StackBased.CompilationNode)
             ' Each block is verified once per compilation, on the first node that reaches it.
             If Not m_BlockConnectionsVerified.Contains(node.Block) Then
                 m_BlockConnectionsVerified.Add(node.Block)

@@ -502,7 +502,7 @@ Namespace Configuration.Bacnet
             End If
         End Sub
 
-        Protected Overrides Sub OnAfterDeserialization(info As Runtime.Serialization.SerializationInfo)
+        Protected Overrides Sub OnAfterDeserialization(info As System.Runtime.Serialization.SerializationInfo)
             MyBase.OnAfterDeserialization(info)
             ' Base units are re-derived after loading, so CovIncrement matches ObjectUnit even
             ' though no property change fired.

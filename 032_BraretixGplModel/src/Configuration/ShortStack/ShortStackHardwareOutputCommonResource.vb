@@ -65,7 +65,7 @@ Namespace Configuration.ShortStack
       ''' <summary>
       ''' Used for serialization
       ''' </summary>
-      Protected Sub New(info As Runtime.Serialization.SerializationInfo, context As Runtime.Serialization.StreamingContext)
+      Protected Sub New(info As System.Runtime.Serialization.SerializationInfo, context As System.Runtime.Serialization.StreamingContext)
          MyBase.New(info, context)
       End Sub
 
@@ -181,7 +181,7 @@ Namespace Configuration.ShortStack
       ''' <summary>
       ''' Used for serialization
       ''' </summary>
-      Protected Sub New(info As Runtime.Serialization.SerializationInfo, context As Runtime.Serialization.StreamingContext)
+      Protected Sub New(info As System.Runtime.Serialization.SerializationInfo, context As System.Runtime.Serialization.StreamingContext)
          MyBase.New(info, context)
       End Sub
 

@@ -34,7 +34,7 @@ Namespace Configuration.ShortStack
     <DefaultResourceMode(ResourceMode.MultipleIndexes Or ResourceMode.MultipleResources Or ResourceMode.SharingAllowed Or ResourceMode.InactiveAllowed Or ResourceMode.Dynamic)> _
     <Common.ResourceConfigurationInfo("SmartVueModule")> _
     <PointTypeId(15)> _
-    Public Class ShortStackSmartVueModuleResource : Inherits ShortStackResource : Implements Common.ISynchronizationManagerResource, Common.ICommonResourceAssociation
+    Public Class ShortStackSmartVueModuleResource : Inherits ShortStackResource : Implements ISynchronizationManagerResource, ICommonResourceAssociation
 
 
         Public Shadows ReadOnly Property Config As SmartVueResource
@@ -108,25 +108,25 @@ Namespace Configuration.ShortStack
             End Get
         End Property
 
-        Public ReadOnly Property CovMinSendTime As DrfConfigurationProperty Implements Common.ICommonResourceAssociation.CovMinSendTime
+        Public ReadOnly Property CovMinSendTime As DrfConfigurationProperty Implements ICommonResourceAssociation.CovMinSendTime
             Get
                 Return GetCommonResource().CovMinSendTime
             End Get
         End Property
 
-        Public ReadOnly Property CovPeriod As DrfConfigurationProperty Implements Common.ICommonResourceAssociation.CovPeriod
+        Public ReadOnly Property CovPeriod As DrfConfigurationProperty Implements ICommonResourceAssociation.CovPeriod
             Get
                 Return GetCommonResource().CovPeriod
             End Get
         End Property
 
-        Public ReadOnly Property OutputVariableName As String Implements Common.ISynchronizationManagerResource.OutputVariableName
+        Public ReadOnly Property OutputVariableName As String Implements ISynchronizationManagerResource.OutputVariableName
             Get
                 Return GetCommonResource().GetCommonVariableName()
             End Get
         End Property
 
-        Public ReadOnly Property OutputVariableFormat As String Implements Common.ISynchronizationManagerResource.OutputVariableFormat
+        Public ReadOnly Property OutputVariableFormat As String Implements ISynchronizationManagerResource.OutputVariableFormat
             Get
                 Return GetCommonResource().GetCommonVariableFormat()
             End Get
@@ -245,8 +245,8 @@ Namespace Configuration.ShortStack
         ''' First-generation devices share one inactive common resource among groups of modules.
         ''' Other generations get a per-module status resource from the helper.
         ''' </summary>
-        Friend Function GetCommonResource() As Common.INetworkVariableStatusResource
-            Dim commonResource As Common.INetworkVariableStatusResource
+        Friend Function GetCommonResource() As INetworkVariableStatusResource
+            Dim commonResource As INetworkVariableStatusResource
             If CType(DevicePlatform, ShortStackPlatform).DeviceTemplate.Generation = ProductGeneration.Generation1 Then
                 'A temperature resource is defined for each group of 4 ComSensors in gen1 devices
                 commonResource = ResourceManager.CreateInactiveResource(Of ShortStackSmartVueModuleCommonResource)(Me.Index \ 4)
@@ -256,7 +256,7 @@ Namespace Configuration.ShortStack
             Return commonResource
         End Function
 
-        Private Function GetCommonResourceName() As String Implements Common.ICommonResourceAssociation.GetCommonResourceName
+        Private Function GetCommonResourceName() As String Implements ICommonResourceAssociation.GetCommonResourceName
             Dim commonResource = GetCommonResource()
             If TypeOf commonResource Is ShortStackNetworkVariableStatusResource Then
                 Return CType(commonResource, ShortStackNetworkVariableStatusResource).NetworkName.Value
@@ -266,7 +266,7 @@ Namespace Configuration.ShortStack
 
         End Function
 
-        Public Function GetCommonNetworkVariable() As INetworkVariable Implements Common.ICommonResourceAssociation.GetCommonNetworkVariable
+        Public Function GetCommonNetworkVariable() As INetworkVariable Implements ICommonResourceAssociation.GetCommonNetworkVariable
             Dim lonService = DevicePlatform.Device.GetService(Of ILonService)
             Dim nv = DirectCast(DirectCast(lonService.LonMarkObjects("Program"), ILonObject).GetObjectFromQuery("NetworkVariables:ProgrammaticName=" & GetCommonResource.GetCommonVariableName, False), INetworkVariable) 'For Sync Manager, always holding a SNVT_temp_p since it's a common out resource
             ' The format is reapplied on every call, so the returned variable always matches the
@@ -364,7 +364,7 @@ Namespace Configuration.ShortStack
         <NonSerialized()>
         Private m_IsStub As Boolean
 
-        Public Sub SetupSynchronizationManagerResource() Implements Common.ISynchronizationManagerResource.SetupSynchronizationManagerResource
+        Public Sub SetupSynchronizationManagerResource() Implements ISynchronizationManagerResource.SetupSynchronizationManagerResource
             ' Address 255 marks the stub. Being a stub also skips the common-resource association
             ' in InternalSetupResource.
             Me.MacAddress.Value = 255

@@ -29,20 +29,20 @@ Public Class ShortStackWirelessSensorInfo
     '''<summary>
     ''' Constructor
     ''' </summary>
-    Public Sub New(ByVal group As ShortStackWirelessSensorGroupInfo, ByVal node As Xml.XmlNode)
+    Public Sub New(ByVal group As ShortStackWirelessSensorGroupInfo, ByVal node As System.Xml.XmlNode)
         Me.Group = group
         Name = Xml.XmlTools.GetAttributeValue("name", node, String.Empty)
         ' A missing eep attribute falls back to the default text. A malformed one makes
         ' GetEquipmentProfileValue throw, which fails this constructor.
         EquipmentProfile = Xml.XmlTools.GetAttributeValue("eep", node, "00-00-00")
         EquipmentProfileValue = GetEquipmentProfileValue(EquipmentProfile)
-        For Each inputNode As Xml.XmlNode In node.SelectNodes("Input")
+        For Each inputNode As System.Xml.XmlNode In node.SelectNodes("Input")
             WirelessSensorInputs.Add(New ShortStackWirelessSensorInputInfo(inputNode))
         Next
         ' Inputs must be loaded before this loop. A property with a repeat attribute marks the
         ' first input whose name matches it, ignoring case. If nothing matches, every input stays
         ' unmarked.
-        For Each propertyNode As Xml.XmlNode In node.SelectNodes("UserProperty|SystemProperty")
+        For Each propertyNode As System.Xml.XmlNode In node.SelectNodes("UserProperty|SystemProperty")
             Dim wsPropertyInfo As New ShortStackWirelessSensorPropertyInfo(propertyNode)
             If Not String.IsNullOrEmpty(wsPropertyInfo.RepeatNode) Then
                 'Find the repeated input

@@ -29,12 +29,12 @@ Public Class ShortStackWirelessSensorInputInfo
     '''<summary>
     ''' Constructor
     ''' </summary>
-    Public Sub New(ByVal node As Xml.XmlNode)
+    Public Sub New(ByVal node As System.Xml.XmlNode)
         Me.WirelessSensorProperties = New List(Of ShortStackWirelessSensorPropertyInfo)
         Id = Xml.XmlTools.GetAttributeValue("id", node, "1")
         Name = Xml.XmlTools.GetAttributeValue("name", node, String.Empty)
         Dim propertiesNodes As Xml.XmlNodeList = node.SelectNodes("UserProperty|SystemProperty")
-        Dim propertyNode As Xml.XmlNode
+        Dim propertyNode As System.Xml.XmlNode
         For Each propertyNode In propertiesNodes
             Me.WirelessSensorProperties.Add(New ShortStackWirelessSensorPropertyInfo(propertyNode))
         Next

@@ -105,7 +105,7 @@ Public Class ShortStackWirelessSensorPropertyInfo
     '''<summary>
     ''' Constructor
     ''' </summary>
-    Public Sub New(ByVal node As Xml.XmlNode)
+    Public Sub New(ByVal node As System.Xml.XmlNode)
         m_Name = Xml.XmlTools.GetAttributeValue("name", node, String.Empty)
         ' A non-integer nameSize or unitId attribute makes Integer.Parse throw, which fails the
         ' whole construction.

@@ -387,7 +387,7 @@ Namespace Shapes.Blocks.ShortStack
       Return Me.PortInfos.ContainsKey(port)
     End Function
 
-    Private Function GetAllPoints() As System.Collections.Generic.List(Of Braretix.Gpl.Model.IPort) Implements Braretix.Gpl.Model.Shapes.INetworkVariablePoint.GetAllPoints
+    Private Function GetAllPoints() As System.Collections.Generic.List(Of Braretix.Gpl.Model.Shapes.Blocks.IPort) Implements Braretix.Gpl.Model.Shapes.Blocks.ShortStack.INetworkVariablePoint.GetAllPoints
       Dim result As New List(Of IPort)
 
       For Each port As InputPort In Me.InputPorts
@@ -414,7 +414,7 @@ Namespace Shapes.Blocks.ShortStack
       Return result
     End Function
 
-    Private Function GetPointName(ByVal port As Braretix.Gpl.Model.IPort) As String Implements Braretix.Gpl.Model.Shapes.INetworkVariablePoint.GetPointName
+    Private Function GetPointName(ByVal port As Braretix.Gpl.Model.Shapes.Blocks.IPort) As String Implements Braretix.Gpl.Model.Shapes.Blocks.ShortStack.INetworkVariablePoint.GetPointName
       Dim info As PortInfo = Nothing
       If Me.Project IsNot Nothing AndAlso Me.PortInfos.TryGetValue(port, info) Then
         ' Don't use GetResource - Resources have not yet been instantiated.
@@ -428,7 +428,7 @@ Namespace Shapes.Blocks.ShortStack
       Return String.Empty
     End Function
 
-    Private Function GetFieldName(ByVal port As Braretix.Gpl.Model.IPort) As String Implements Braretix.Gpl.Model.Shapes.INetworkVariablePoint.GetFieldName
+    Private Function GetFieldName(ByVal port As Braretix.Gpl.Model.Shapes.Blocks.IPort) As String Implements Braretix.Gpl.Model.Shapes.Blocks.ShortStack.INetworkVariablePoint.GetFieldName
       Dim info As PortInfo = Nothing
       If Me.PortInfos.TryGetValue(port, info) Then
         Return info.Field.FullName
@@ -436,13 +436,13 @@ Namespace Shapes.Blocks.ShortStack
       Return String.Empty
     End Function
 
-    Private Function GetPointType(ByVal port As Braretix.Gpl.Model.IPort) As Braretix.Network.Data.Lon.TypeFormatInfo Implements Braretix.Gpl.Model.Shapes.INetworkVariablePoint.GetPointType
+    Private Function GetPointType(ByVal port As Braretix.Gpl.Model.Shapes.Blocks.IPort) As Braretix.Network.Data.Lon.TypeFormatInfo Implements Braretix.Gpl.Model.Shapes.Blocks.ShortStack.INetworkVariablePoint.GetPointType
       ' Callers must pass an NV port of a block that is in a project. Configuration property ports
       ' and unknown ports get Nothing from GetNetworkVariable.
       Return DirectCast(GetNetworkVariable(port), Braretix.Network.Data.Lon.INetworkVariable).Type
     End Function
 
-    Private Function GetNetworkVariable(ByVal port As Braretix.Gpl.Model.IPort) As Braretix.Network.Data.Lon.INetworkVariable Implements Braretix.Gpl.Model.Shapes.INetworkVariablePoint.GetNetworkVariable
+    Private Function GetNetworkVariable(ByVal port As Braretix.Gpl.Model.Shapes.Blocks.IPort) As Braretix.Network.Data.Lon.INetworkVariable Implements Braretix.Gpl.Model.Shapes.Blocks.ShortStack.INetworkVariablePoint.GetNetworkVariable
       Dim info As PortInfo = Nothing
       If Me.Project IsNot Nothing AndAlso Me.PortInfos.TryGetValue(port, info) Then
         Dim resource As ShortStackGenericLonMarkObjectResource = DirectCast(Me.Project.ResourceManager.CreateInactiveResource(GetType(ShortStackGenericLonMarkObjectResource), 0), ShortStackGenericLonMarkObjectResource)
