@@ -8,7 +8,7 @@ Namespace Configuration.ShortStack
     ''' <summary>
     ''' The "LcdConfig" name matches the memory map entry that sizes ConfigurationData.
     ''' </summary>
-    <Serializable(), Description("Lcd Screen"), DefaultResourceMode(ResourceMode.SingleIndex Or ResourceMode.SingleResource Or ResourceMode.SharingAllowed Or ResourceMode.InactiveAllowed), ResourceConfigurationInfo("LcdConfig")>
+    <Serializable(), Description("Lcd Screen"), DefaultResourceMode(ResourceMode.SingleIndex Or ResourceMode.SingleResource Or ResourceMode.SharingAllowed Or ResourceMode.InactiveAllowed), Common.ResourceConfigurationInfo("LcdConfig")>
     Public Class ShortStackLcdScreenResource
         Inherits ShortStackResource
         Implements ICustomProjectResourceInsertion

@@ -21,7 +21,7 @@ Namespace Configuration.ShortStack
 	''' value is read from a network variable shared with the other outputs.
 	''' </summary>
 	<Serializable()>
-	<Description("Sunblind Output")>
+	<ComponentModel.Description("Sunblind Output")>
 	<IncludeInStatistics(True)>
 	<DefaultResourceMode(ResourceMode.MultipleIndexes Or ResourceMode.Dynamic Or ResourceMode.InactiveAllowed Or ResourceMode.SharingAllowed Or ResourceMode.MultipleResources)>
 	<Braretix.Gpl.Model.Configuration.Common.ResourceConfigurationInfo("SunblindOutput")> _

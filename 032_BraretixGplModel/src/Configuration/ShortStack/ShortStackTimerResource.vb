@@ -7,7 +7,7 @@ Namespace Configuration.ShortStack
     ''' </summary>
     <Serializable, System.ComponentModel.Description("Timer"), IncludeInStatistics, _
     DefaultResourceMode(ResourceMode.MultipleIndexes Or ResourceMode.SharingAllowed Or ResourceMode.InactiveAllowed Or ResourceMode.Dynamic Or ResourceMode.MultipleResources)> _
-    <ResourceConfigurationInfo("Timer")>
+    <Common.ResourceConfigurationInfo("Timer")>
     Public Class ShortStackTimerResource
         Inherits ShortStackResource
         Public ReadOnly Property Direction As EnumerationProperty(Of TimerDirection)
