@@ -238,10 +238,10 @@ Namespace CustomEnumerations
 
 #Region " Enumeration name "
 
-        Public Function GenerateEnumerationName() As String Implements IEnumerationManager.GenerateEnumerationName
+        Public Function GenerateEnumerationName() As String
             Return GenerateEnumerationName("Enumeration")
         End Function
-        Public Function GenerateEnumerationName(ByVal prefix As String) As String Implements IEnumerationManager.GenerateEnumerationName
+        Public Function GenerateEnumerationName(ByVal prefix As String) As String
             ' Starts one past the current count and steps upward until the name is free. With 3
             ' enumerations and "Enumeration 4" taken, the result is "Enumeration 5".
             Dim i As Integer = Enumerations.Count + 1
@@ -261,7 +261,7 @@ Namespace CustomEnumerations
             Return prefix & " " & suffix
         End Function
 
-        Public Function EnumerationNameExists(ByVal name As String) As Boolean Implements IEnumerationManager.EnumerationNameExists
+        Public Function EnumerationNameExists(ByVal name As String) As Boolean
             ' InvariantCulture comparison is case-sensitive, so "Enumeration 1" and "enumeration
             ' 1" count as different names.
             Return Enumerations.GetEnumerationFromName(name, StringComparison.InvariantCulture) IsNot Nothing

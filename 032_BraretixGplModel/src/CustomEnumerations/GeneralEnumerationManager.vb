@@ -91,31 +91,31 @@ Namespace CustomEnumerations
 
 #Region " INTERNAL OPTIONS PROPERTIES "
 
-        Public ReadOnly Property IsReadOnly As Boolean
+        Public ReadOnly Property IsReadOnly As Boolean Implements IEnumerationManager.IsReadOnly
             Get
                 Return True
             End Get
         End Property
 
-        Public ReadOnly Property ManagerName As String
+        Public ReadOnly Property ManagerName As String Implements IEnumerationManager.ManagerName
             Get
                 Return "General Enumerations"
             End Get
         End Property
 
-        Public ReadOnly Property ManagerKey As String
+        Public ReadOnly Property ManagerKey As String Implements IEnumerationManager.ManagerKey
             Get
                 Return Key
             End Get
         End Property
 
-        Public ReadOnly Property SupportsGroups As Boolean
+        Public ReadOnly Property SupportsGroups As Boolean Implements IEnumerationManager.SupportsGroups
             Get
                 Return True
             End Get
         End Property
 
-        Public ReadOnly Property SupportsRangeMembers As Boolean
+        Public ReadOnly Property SupportsRangeMembers As Boolean Implements IEnumerationManager.SupportsRangeMembers
             Get
                 Return True
             End Get
@@ -125,13 +125,13 @@ Namespace CustomEnumerations
 
 #Region " CREATION RESTRICTION PROPERTIES "
 
-        Public ReadOnly Property MinValue As Double
+        Public ReadOnly Property MinValue As Double Implements IEnumerationManager.MinValue
             Get
                 Return Double.MinValue
             End Get
         End Property
 
-        Public ReadOnly Property MaxValue As Double
+        Public ReadOnly Property MaxValue As Double Implements IEnumerationManager.MaxValue
             Get
                 Return Double.MaxValue
             End Get
@@ -143,7 +143,7 @@ Namespace CustomEnumerations
             End Get
         End Property
 
-        Public ReadOnly Property MemberValuesMustBeConsecutive As Boolean
+        Public ReadOnly Property MemberValuesMustBeConsecutive As Boolean Implements IEnumerationManager.MemberValuesMustBeConsecutive
             Get
                 Return False
             End Get
@@ -153,7 +153,7 @@ Namespace CustomEnumerations
 
 #Region " CREATION OPTIONS PROPERTIES "
 
-        Public ReadOnly Property GeneratesEnumerationKeys As Boolean
+        Public ReadOnly Property GeneratesEnumerationKeys As Boolean Implements IEnumerationManager.GeneratesEnumerationKeys
             Get
                 Return False
             End Get
@@ -163,7 +163,7 @@ Namespace CustomEnumerations
 
 #Region " STATE PROPERTIES "
 
-        Public ReadOnly Property HasChanges As Boolean
+        Public ReadOnly Property HasChanges As Boolean Implements IEnumerationManager.HasChanges
             Get
                 Return False
             End Get

@@ -33,6 +33,16 @@ Namespace CustomEnumerations
   Public Interface IEnumerationManager
     Inherits IEnumerationContainer
 
+    ReadOnly Property IsReadOnly As Boolean
+    ReadOnly Property ManagerName As String
+    ReadOnly Property ManagerKey As String
+    ReadOnly Property SupportsGroups As Boolean
+    ReadOnly Property SupportsRangeMembers As Boolean
+    ReadOnly Property MinValue As Double
+    ReadOnly Property MaxValue As Double
+    ReadOnly Property MemberValuesMustBeConsecutive As Boolean
+    ReadOnly Property GeneratesEnumerationKeys As Boolean
+    ReadOnly Property HasChanges As Boolean
     ReadOnly Property MaximumMemberNameLength As Integer
 
     ''' <summary>
@@ -62,6 +72,8 @@ Namespace CustomEnumerations
   ''' Mark Enumeration Members
   ''' </summary>
   Public Interface IEnumerationMember
+
+    Property TextValue As String
 
     ''' <summary>
     ''' Check if the value is handled by the member

@@ -31,7 +31,7 @@ Namespace CustomEnumerations
 
 #Region " Properties "
 
-        Public Property TextValue As String
+        Public Property TextValue As String Implements IEnumerationMember.TextValue
             Get
                 Return m_TextValue
             End Get

@@ -39,12 +39,12 @@ Namespace Configuration.Bacnet
 #End Region
 
 #Region "Public properties"
-        Public ReadOnly Property Enumerations As EnumerationCollection
+        Public ReadOnly Property Enumerations As EnumerationCollection Implements IEnumerationContainer.Enumerations
             Get
                 Return m_Enumerations
             End Get
         End Property
-        Public ReadOnly Property Groups As EnumerationGroupCollection
+        Public ReadOnly Property Groups As EnumerationGroupCollection Implements IEnumerationContainer.Groups
             Get
                 Return m_Groups
             End Get

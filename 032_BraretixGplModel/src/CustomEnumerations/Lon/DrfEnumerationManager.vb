@@ -68,31 +68,31 @@ Namespace CustomEnumerations.Lon
 
 #Region " INTERNAL OPTIONS PROPERTIES "
 
-        Public ReadOnly Property IsReadOnly As Boolean
+        Public ReadOnly Property IsReadOnly As Boolean Implements IEnumerationManager.IsReadOnly
             Get
                 Return True
             End Get
         End Property
 
-        Public ReadOnly Property ManagerName As String
+        Public ReadOnly Property ManagerName As String Implements IEnumerationManager.ManagerName
             Get
                 Return "LonMark Drf Enumerations"
             End Get
         End Property
 
-        Public ReadOnly Property ManagerKey As String
+        Public ReadOnly Property ManagerKey As String Implements IEnumerationManager.ManagerKey
             Get
                 Return Key
             End Get
         End Property
 
-        Public ReadOnly Property SupportsGroups As Boolean
+        Public ReadOnly Property SupportsGroups As Boolean Implements IEnumerationManager.SupportsGroups
             Get
                 Return True
             End Get
         End Property
 
-        Public ReadOnly Property SupportsRangeMembers As Boolean
+        Public ReadOnly Property SupportsRangeMembers As Boolean Implements IEnumerationManager.SupportsRangeMembers
             Get
                 Return False
             End Get
@@ -105,13 +105,13 @@ Namespace CustomEnumerations.Lon
         ''' <summary>
         ''' Member values are limited to the signed 16-bit range, -32768 to 32767.
         ''' </summary>
-        Public ReadOnly Property MinValue As Double
+        Public ReadOnly Property MinValue As Double Implements IEnumerationManager.MinValue
             Get
                 Return Short.MinValue
             End Get
         End Property
 
-        Public ReadOnly Property MaxValue As Double
+        Public ReadOnly Property MaxValue As Double Implements IEnumerationManager.MaxValue
             Get
                 Return Short.MaxValue
             End Get
@@ -123,7 +123,7 @@ Namespace CustomEnumerations.Lon
             End Get
         End Property
 
-        Public ReadOnly Property MemberValuesMustBeConsecutive As Boolean
+        Public ReadOnly Property MemberValuesMustBeConsecutive As Boolean Implements IEnumerationManager.MemberValuesMustBeConsecutive
 
             Get
                 Return False
@@ -135,7 +135,7 @@ Namespace CustomEnumerations.Lon
 
 #Region " CREATION OPTIONS PROPERTIES "
 
-        Public ReadOnly Property GeneratesEnumerationKeys As Boolean
+        Public ReadOnly Property GeneratesEnumerationKeys As Boolean Implements IEnumerationManager.GeneratesEnumerationKeys
             Get
                 Return False
             End Get
@@ -145,7 +145,7 @@ Namespace CustomEnumerations.Lon
 
 #Region " STATE PROPERTIES "
 
-        Public ReadOnly Property HasChanges As Boolean
+        Public ReadOnly Property HasChanges As Boolean Implements IEnumerationManager.HasChanges
             Get
                 Return False
             End Get
