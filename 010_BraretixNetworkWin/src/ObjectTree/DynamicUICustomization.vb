@@ -13,12 +13,46 @@ Public MustInherit Class DynamicUICustomizationHandler
     ' must also stay the same so Dispose detaches the handler it attached.
     If CustomizesPropertyEditors Then
       AddHandler Me.DynamicUIControl.Builder.EditorCreator.EditorCreated, AddressOf OnEditorCreated
+      AddHandler Me.DynamicUIControl.Builder.EditorCreator.EditorCreating, AddressOf OnEditorCreating
+    End If
+    If CustomizesGroupControl Then
+      AddHandler Me.DynamicUIControl.Builder.PropertyContainerBuilder.PropertyGroupGenerated, AddressOf OnPropertyGroupGenerated
     End If
   End Sub
 
   Public MustOverride ReadOnly Property CustomizesPropertyEditors() As Boolean
   Public MustOverride Function CanCustomizePropertyEditor(ByVal prop As ObjectProperty, ByVal editor As PropertyEditor) As Boolean
   Public MustOverride Sub CustomizePropertyEditor(ByVal prop As ObjectProperty, ByVal editor As PropertyEditor)
+
+  ''' <summary>
+  ''' A handler that supplies the editor of some properties itself returns True for them, and sets
+  ''' e.Editor in CreatePropertyEditor.
+  ''' </summary>
+  Public Overridable Function CanCreatePropertyEditor(ByVal prop As ObjectProperty, ByVal e As EditorCreatingEventArgs) As Boolean
+    Return False
+  End Function
+
+  Public Overridable Sub CreatePropertyEditor(ByVal prop As ObjectProperty, ByVal e As EditorCreatingEventArgs)
+  End Sub
+
+  ''' <summary>
+  ''' Read once, in the constructor, like CustomizesPropertyEditors.
+  ''' </summary>
+  Public Overridable ReadOnly Property CustomizesGroupControl() As Boolean
+    Get
+      Return False
+    End Get
+  End Property
+
+  Public Overridable Function CanCustomizeGroupControl(ByVal group As PropertyGroup, ByVal props As List(Of ObjectProperty), ByVal container As Control) As Boolean
+    Return False
+  End Function
+
+  ''' <summary>
+  ''' Adjusts the control the builder generated for a property group.
+  ''' </summary>
+  Public Overridable Sub CustomizeGroupControl(ByVal group As PropertyGroup, ByVal props As List(Of ObjectProperty), ByVal container As Control)
+  End Sub
 
 #Region " Dynamic UI Control "
   Private m_DynamicUIControl As PropertyContainerDynamicUI
@@ -44,6 +78,10 @@ Public MustInherit Class DynamicUICustomizationHandler
 
     If CustomizesPropertyEditors Then
       RemoveHandler DynamicUIControl.Builder.EditorCreator.EditorCreated, AddressOf OnEditorCreated
+      RemoveHandler DynamicUIControl.Builder.EditorCreator.EditorCreating, AddressOf OnEditorCreating
+    End If
+    If CustomizesGroupControl Then
+      RemoveHandler DynamicUIControl.Builder.PropertyContainerBuilder.PropertyGroupGenerated, AddressOf OnPropertyGroupGenerated
     End If
 
     InternalDispose()
@@ -56,6 +94,18 @@ Public MustInherit Class DynamicUICustomizationHandler
   ''' Releases what a handler holds; called once by Dispose while DynamicUIControl is still set.
   ''' </summary>
   Protected Overridable Sub InternalDispose()
+  End Sub
+
+  Private Sub OnEditorCreating(ByVal sender As Object, ByVal e As EditorCreatingEventArgs)
+    If CanCreatePropertyEditor(e.Property, e) Then
+      CreatePropertyEditor(e.Property, e)
+    End If
+  End Sub
+
+  Private Sub OnPropertyGroupGenerated(ByVal sender As Object, ByVal e As UIGeneration.PropertyGroupGeneratedEventArgs)
+    If CanCustomizeGroupControl(e.Group, e.ListOfProperties, e.ContainerControl) Then
+      CustomizeGroupControl(e.Group, e.ListOfProperties, e.ContainerControl)
+    End If
   End Sub
 
   Public Sub OnEditorCreated(ByVal sender As Object, ByVal e As EditorCreatedEventArgs)

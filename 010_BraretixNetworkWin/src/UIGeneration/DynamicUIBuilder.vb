@@ -10,14 +10,14 @@ Namespace UIGeneration
 Public Class DynamicUIBuilder
 
     Private m_GroupingStyler As UIGroupStyler
-    Private m_PropertyContainerBuilder As PropertyContainerUIBuilder
+    Private m_PropertyContainerBuilder As PropertyContainerUIBuilder = New TablePropertyContainerUIBuilder
     Private m_ContainersToExclude As New List(Of IObjectPropertyContainer)
     Private m_RootControlBackColor As Color
 
     Private m_LastPropertyFocused As ObjectProperty
     Private m_ControlToFocusWhenDone As Control
 
-    Private m_EditorCreator As IProperyEditorCreator
+    Private m_EditorCreator As IProperyEditorCreator = New GeneralPropertyEditorCreator
     Private m_PreserveTargetControlScrollPosition As Boolean
     Private m_PreviousTargetControlScrollPosition As Point
 
@@ -209,7 +209,7 @@ Public Class DynamicUIBuilder
     End Sub
 
     Public Function CreateEditor(ByVal prop As ObjectProperty) As PropertyEditor
-        ' EditorCreator must be set, since there is no default here. The editor for the last
+        ' EditorCreator must not be set to Nothing (a GeneralPropertyEditorCreator by default). The editor for the last
         ' focused property is remembered so BuildUI can refocus it.
         Dim ed = EditorCreator.CreatePropertyEditor(prop)
         If ed IsNot Nothing AndAlso prop Is m_LastPropertyFocused Then
