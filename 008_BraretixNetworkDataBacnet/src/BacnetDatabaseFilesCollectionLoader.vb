@@ -15,7 +15,7 @@ Public Class BacnetDatabaseFilesCollectionLoader
     End Property
 
     Private m_Enabled As Boolean = True
-    Public Property Enabled As Boolean
+    Public Property Enabled As Boolean Implements INetworkObjectCollectionLoader.Enabled
         Get
             Return m_Enabled
         End Get
@@ -55,7 +55,7 @@ Public Class BacnetDatabaseFilesCollectionLoader
         Catch ex As DatabaseTransactionException
             ' ErrorOnFileRead is treated as an empty listing; every other database error is
             ' rethrown.
-            If ex.ErrorCode <> DatabaseResponseCode.ErrorOnFileRead Then
+            If ex.ErrorCode <> DatabaseResponseCode.FileError Then
                 Throw
             End If
         End Try
