@@ -337,13 +337,13 @@ Partial Public Class SchedulerApplication
 
                 Case (ip2SdkDeviceType IsNot Nothing AndAlso Device.GetService(ip2SdkDeviceType) IsNot Nothing)
                     m_DateRangeAnyRuleOnAction = True
-                    PlatForm = New IP2PlatForm(Me, m_ScheduleNames.Count, m_CalendarNames.Count)
+                    PlatForm = New IP2PlatForm(Me, If(m_ScheduleNames?.Count, 0), If(m_CalendarNames?.Count, 0))
                 Case (Device.GetService(Of IBacnetService)() IsNot Nothing)
                     m_DateRangeAnyRuleOnAction = True
 
                     If ip2SdkExpressDeviceType IsNot Nothing _
                         AndAlso Device.GetService(ip2SdkExpressDeviceType) IsNot Nothing Then
-                        PlatForm = New BacnetIPPlatForm(Me, m_ScheduleNames.Count, m_CalendarNames.Count)
+                        PlatForm = New BacnetIPPlatForm(Me, If(m_ScheduleNames?.Count, 0), If(m_CalendarNames?.Count, 0))
                     Else
                         PlatForm = New BacnetPlatForm(Me)
                     End If
