@@ -116,8 +116,8 @@ Namespace Configuration
         ''' Get or set the resource type name property
         ''' </summary>
         <ComponentModel.Browsable(False)>
-        <XmlElementName("ResourceType")>
-        <XmlRepresentationAttribute(XmlRepresentation.Element)>
+        <Braretix.Shared.Serialization.XmlElementName("ResourceType")>
+        <XmlRepresentationAttribute(XmlRepresentation.AsElement)>
         Public Overridable ReadOnly Property ResourceTypeName() As GenericProperty(Of String)
             Get
                 ' Holds Type.FullName, which GetResourceType compares against the resolved types.
@@ -129,11 +129,11 @@ Namespace Configuration
         ''' Get or set the resource instance property
         ''' </summary>
         <ComponentModel.DisplayName("Resource instance")>
-        <XmlElementName("ResourceNumber")>
+        <Braretix.Shared.Serialization.XmlElementName("ResourceNumber")>
         <Range(0, 4194303)>
         <CustomEnumProvider("OnGetProjectResourceInstances", False, True, True)>
         <Operational(True)>
-        <XmlRepresentationAttribute(XmlRepresentation.Element)>
+        <XmlRepresentationAttribute(XmlRepresentation.AsElement)>
         Public Overridable ReadOnly Property ResourceInstance() As GenericProperty(Of Integer)
             Get
                 ' Holds the resource's displayed index (GetIndexToDisplay), not its position in
