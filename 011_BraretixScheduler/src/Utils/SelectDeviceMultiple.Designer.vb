@@ -30,7 +30,7 @@ Namespace Utils
             Me.chkFilter = New System.Windows.Forms.CheckBox()
             Me.ImageList1 = New System.Windows.Forms.ImageList(Me.components)
             Me.HelpProvider1 = New Braretix.Win.Forms.HelpProvider()
-            Me.utwNetwork = New NetworkExplorer()
+            Me.utwNetwork = New Gpl.UI.Utils.NetworkExplorer()
             Me.TableLayoutPanel1.SuspendLayout()
             CType(Me.utwNetwork, System.ComponentModel.ISupportInitialize).BeginInit()
             Me.SuspendLayout()
@@ -152,7 +152,7 @@ Namespace Utils
         Friend WithEvents Cancel_Button As System.Windows.Forms.Button
         Friend WithEvents lblNumberOfDevices As System.Windows.Forms.Label
         Friend WithEvents chkFilter As System.Windows.Forms.CheckBox
-        Friend WithEvents utwNetwork As NetworkExplorer
+        Friend WithEvents utwNetwork As Gpl.UI.Utils.NetworkExplorer
         Friend WithEvents ImageList1 As System.Windows.Forms.ImageList
         Friend WithEvents HelpProvider1 As Braretix.Win.Forms.HelpProvider
 
