@@ -19,8 +19,7 @@ Public Class CalendarEntryProperties
         End Get
         Set(value As FlowDirection)
             Me.PanelFlowLayoutBackGround.FlowDirection = value
-            Me.StartRange.FlowDirection = If(value = FlowDirection.LeftToRight, FlowDirection.TopDown, value)
-            Me.EndRange.FlowDirection = Me.StartRange.FlowDirection
+            Me.PanelDateRange.FlowDirection = value
         End Set
     End Property
 
@@ -107,7 +106,7 @@ Public Class CalendarEntryProperties
         Me.DateTimeEditor = New Infragistics.Win.UltraWinEditors.UltraDateTimeEditor
         Me.GroupBoxDate = New Infragistics.Win.Misc.UltraGroupBox With {.Text = "Date", .AutoSize = True, .AutoSizeMode = AutoSizeMode.GrowAndShrink}
         Me.PanelDate = New FlowLayoutPanel With {.Dock = DockStyle.Fill, .FlowDirection = FlowDirection.TopDown, .WrapContents = False, .AutoSize = True}
-        Me.PanelDateRange = New FlowLayoutPanel With {.Dock = DockStyle.Fill, .FlowDirection = FlowDirection.LeftToRight, .AutoSize = True}
+        Me.PanelDateRange = New FlowLayoutPanel With {.Dock = DockStyle.Fill, .FlowDirection = FlowDirection.TopDown, .WrapContents = False, .AutoSize = True}
         Me.StartRange = New DateRangeWithGroupBox With {.Title = "Start Date"}
         Me.EndRange = New DateRangeWithGroupBox With {.Title = "End Date"}
         Me.PanelSpace = New Panel With {.Size = New Size(185, 6)}
