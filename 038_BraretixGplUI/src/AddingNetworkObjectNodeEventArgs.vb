@@ -1,3 +1,4 @@
+Namespace Utils
 ''' <summary>
 ''' Represents the arguments used when a network child node is being created under its parent node
 ''' </summary>
@@ -41,3 +42,4 @@ Public Class AddingNetworkObjectNodeEventArgs
 #End Region
 
 End Class
+End Namespace

@@ -13,7 +13,7 @@ Public Enum ModuleObjectCommandGroup
     ''' <summary>
     ''' Unlike the GroupDisplayName items, these carry an input type as well as text.
     ''' </summary>
-    <GroupEnumItem("Space Temperature", SmartVueInputType.SpaceTemperature)> CommSensorSpaceTemp = 4
+    <GroupEnumItem("Space Temperature", SmartVueInputType.SpaceTemp)> CommSensorSpaceTemp = 4
     <GroupEnumItem("Humidity", SmartVueInputType.Humidity)> CommSensorHumidity = 5
     <GroupEnumItem("CO2", SmartVueInputType.CO2)> CommSensorCO2 = 6
     <GroupEnumItem("Motion", SmartVueInputType.Motion)> CommSensorMotion = 7

@@ -84,6 +84,9 @@ Partial Public Class SmartVueSceneConfigurator
 
     End Sub
 
+    ' Index that makes AddItemIntoView append the node after its siblings.
+    Private Const LastItemIndex As Integer = -1
+
     ''' <summary>
     ''' Only the top scene of a branch uses index, selectNode and invokeBeginEdit; descendants are
     ''' always appended without selection or edit. The three handlers attached here must match those
