@@ -179,7 +179,7 @@ Namespace Documents
 			End Set
 		End Property
 
-		Public Overrides Sub Print(document As Printing.PrintDocument)
+		Public Overrides Sub Print(document As System.Drawing.Printing.PrintDocument)
 			m_View.Print(document)
 		End Sub
 	End Class

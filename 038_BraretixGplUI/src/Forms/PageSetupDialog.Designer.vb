@@ -1,4 +1,4 @@
-Namespace Forms
+Namespace Printing
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
 Partial Class PageSetupDialog
     Inherits System.Windows.Forms.Form

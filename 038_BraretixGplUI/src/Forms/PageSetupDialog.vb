@@ -4,7 +4,7 @@ Imports Braretix.Gpl.Model.DrawingDocument
 Imports Braretix.Network.Data
 Imports Braretix.Shared.Runtime
 
-Namespace Forms
+Namespace Printing
 ''' <summary>A dialog to set up a document or a printer</summary>
 ''' <remarks>
 ''' <para>In order to work correctly, the PageSettings displayed by the <see cref="PageSetupDialog"/> 
@@ -657,11 +657,11 @@ Partial Public Class PageSetupDialog
     ''' <returns>Print margi used for zoom calculation</returns>
     ''' <remarks>Depending of the printer, print margins could be larger than the expected one.
     ''' Printers do not accept margins that are smaller than HardMarginx and HardMarginY</remarks>
-    Private Function GetAdjustedPrintingMargins() As Printing.Margins
+    Private Function GetAdjustedPrintingMargins() As System.Drawing.Printing.Margins
         If m_PrintDocument Is Nothing Then Throw New InvalidOperationException("Uninitialized print document")
         ' Cloned so that raising values to the hard margins leaves the print document's own
         ' margins unchanged. HardMarginX bounds left and right; HardMarginY bounds top and bottom.
-        Dim printMargins As Printing.Margins = m_PrintDocument.DefaultPageSettings.Margins.Clone()
+        Dim printMargins As System.Drawing.Printing.Margins = m_PrintDocument.DefaultPageSettings.Margins.Clone()
 
         'HardMarginY or Hardmargin could be > 0 when using certains printer drivers (HP Laserjet)
         If printMargins.Left < m_PrintDocument.DefaultPageSettings.HardMarginX Then printMargins.Left = CType(m_PrintDocument.DefaultPageSettings.HardMarginX, Integer)

@@ -37,11 +37,11 @@ Public Class ReportConfiguration
   ''' <summary>
   ''' Passes straight through to m_Report, so Report must be set before this property is used.
   ''' </summary>
-  Public Property PrintDocument() As Printing.PrintDocument
+  Public Property PrintDocument() As System.Drawing.Printing.PrintDocument
     Get
       Return m_Report.PrintDocument
     End Get
-    Set(ByVal value As Printing.PrintDocument)
+    Set(ByVal value As System.Drawing.Printing.PrintDocument)
       m_Report.PrintDocument = value
     End Set
   End Property
@@ -259,7 +259,7 @@ Public Class ReportConfiguration
       Dim margins As String()
       margins = My.Settings.ReportMargins.Split("|"c)
 
-      Dim _margins As New Printing.Margins(Int32.Parse(margins(0)), Int32.Parse(margins(1)), Int32.Parse(margins(2)), Int32.Parse(margins(3)))
+      Dim _margins As New System.Drawing.Printing.Margins(Int32.Parse(margins(0)), Int32.Parse(margins(1)), Int32.Parse(margins(2)), Int32.Parse(margins(3)))
 
       m_Report.PrintDocument.PrinterSettings.DefaultPageSettings.Margins = _margins
     End If

@@ -10,7 +10,7 @@ Public MustInherit Class Subreport
     ''' </summary>
     Private m_PageNumber As Integer = -1
     Private m_Font As Font
-    Private m_PrintAction As Printing.PrintAction
+    Private m_PrintAction As System.Drawing.Printing.PrintAction
     Private m_PrintHeader As Boolean
     Private m_PrintFooter As Boolean
 
@@ -122,7 +122,7 @@ Public MustInherit Class Subreport
     ''' The label sits in the bottom-right corner of the printable area. Bottom is then raised by
     ''' its height so later content stays above it.
     ''' </summary>
-    Protected Function PrintPageNumber(ByVal e As Printing.PrintPageEventArgs) As Boolean
+    Protected Function PrintPageNumber(ByVal e As System.Drawing.Printing.PrintPageEventArgs) As Boolean
         Dim BoundingRectangle As Rectangle = New Rectangle()
         Dim Text As String = "Page " & Me.PageNumber
 
@@ -140,7 +140,7 @@ Public MustInherit Class Subreport
     ''' <summary>
     ''' Grey guide lines run across the whole page at each margin edge.
     ''' </summary>
-    Protected Sub PrintMarginBounds(ByVal e As Printing.PrintPageEventArgs)
+    Protected Sub PrintMarginBounds(ByVal e As System.Drawing.Printing.PrintPageEventArgs)
         e.Graphics.DrawLine( _
             Pens.Gray, _
             New Point(e.MarginBounds.Left, e.PageBounds.Top), _
@@ -332,7 +332,7 @@ Public Class SubreportDataGridViewTable
             Me.PrintPageNumber(e)
         End If
         ' Margin guides are drawn only in print preview, never on paper.
-        If Me.Report.PrintMargins And Me.PrintAction = Printing.PrintAction.PrintToPreview Then
+        If Me.Report.PrintMargins And Me.PrintAction = System.Drawing.Printing.PrintAction.PrintToPreview Then
             PrintMarginBounds(e)
         End If
 
@@ -654,7 +654,7 @@ Public Class SubreportDataGridViewTable
         Return True
     End Function
 
-    Private Function GetCenteredHorizontaly(ByVal cell As Rectangle, ByVal text As String, ByVal font As Font, ByVal e As Printing.PrintPageEventArgs) As Rectangle
+    Private Function GetCenteredHorizontaly(ByVal cell As Rectangle, ByVal text As String, ByVal font As Font, ByVal e As System.Drawing.Printing.PrintPageEventArgs) As Rectangle
         Dim r As Rectangle = cell
         r.Width = CInt(Math.Min(cell.Width, e.Graphics.MeasureString(text, font).Width + 1))
         r.X = cell.X + (cell.Width - r.Width) \ 2
@@ -666,7 +666,7 @@ Public Class SubreportDataGridViewTable
     ''' division. Example: a 30 high cell with 21 high text gets Y + 4. The X position and width
     ''' stay those of the cell.
     ''' </summary>
-    Private Function GetCenteredVerticaly(ByVal cell As Rectangle, ByVal text As String, ByVal font As Font, ByVal e As Printing.PrintPageEventArgs) As Rectangle
+    Private Function GetCenteredVerticaly(ByVal cell As Rectangle, ByVal text As String, ByVal font As Font, ByVal e As System.Drawing.Printing.PrintPageEventArgs) As Rectangle
         Dim r As Rectangle = cell
         If Me.m_WrapText Then
             r.Height = CInt(Math.Min(cell.Height, e.Graphics.MeasureString(text, font, New SizeF(cell.Width, 0)).Height + 1))
@@ -681,7 +681,7 @@ Public Class SubreportDataGridViewTable
     ''' This centres the text both ways, and its rectangle never goes outside the cell. Example: a
     ''' 100 wide cell with 41 wide text gets X + 29.
     ''' </summary>
-    Private Function GetCentered(ByVal cell As Rectangle, ByVal text As String, ByVal font As Font, ByVal e As Printing.PrintPageEventArgs) As Rectangle
+    Private Function GetCentered(ByVal cell As Rectangle, ByVal text As String, ByVal font As Font, ByVal e As System.Drawing.Printing.PrintPageEventArgs) As Rectangle
         Dim r As Rectangle = cell
         r.Width = CInt(Math.Min(cell.Width, e.Graphics.MeasureString(text, font).Width + 1))
         If Me.m_WrapText Then

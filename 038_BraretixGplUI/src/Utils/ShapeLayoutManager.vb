@@ -27,7 +27,7 @@ Public Class ShapeLayoutManager
     ''' Moves the shape only and never resizes it. Right and Bottom keep the shape's own size and
     ''' line up its far edge with the master's.
     ''' </summary>
-    Public Sub AlignShapeToMaster(ByVal masterShape As IGraphicalObject, ByVal shapeToAlign As IGraphicalObject, ByVal mode As Braretix.Gpl.UI.ShapeAlignMode)
+    Public Sub AlignShapeToMaster(ByVal masterShape As IGraphicalObject, ByVal shapeToAlign As IGraphicalObject, ByVal mode As ShapeAlignMode)
         Select Case mode
             Case ShapeAlignMode.Left
                 shapeToAlign.Left = masterShape.Left
@@ -55,7 +55,7 @@ Public Class ShapeLayoutManager
         End Select
     End Sub
 
-    Public Sub AlignSelectedShapes(ByVal fromDocument As DrawingDocumentController, ByVal mode As Braretix.Gpl.UI.ShapeAlignMode)
+    Public Sub AlignSelectedShapes(ByVal fromDocument As DrawingDocumentController, ByVal mode As ShapeAlignMode)
         Dim selectedShapes() As IGraphicalObject = fromDocument.SelectedShapes
         ' With an empty selection, no batch update is opened and no command is recorded.
         If selectedShapes.Length = 0 Then Exit Sub

@@ -6,7 +6,7 @@ Namespace Documents.Views
         Private WithEvents m_DocumentController As TextDocumentController
         Private m_ManualUpdate As Boolean
         Private m_Locked As Boolean
-        Private WithEvents m_DocumentPrint As Printing.PrintDocument
+        Private WithEvents m_DocumentPrint As System.Drawing.Printing.PrintDocument
 
         Public Sub New()
             ' This call is required by the Windows Form Designer.
@@ -80,7 +80,7 @@ Namespace Documents.Views
             Close()
         End Sub
 
-        Public Sub Print(document As Printing.PrintDocument) Implements IDocumentView.Print
+        Public Sub Print(document As System.Drawing.Printing.PrintDocument) Implements IDocumentView.Print
             Dim printer As New Braretix.Win.Controls.RichTextBoxPrinter(rtbText, document)
             printer.Print()
         End Sub
