@@ -43,7 +43,7 @@ Namespace UIPlatforms
             ' The resource name depends on the namespace of GplApplicationRuntimeManager, so
             ' moving that type breaks the lookup. A missing resource gives Nothing, and the
             ' StreamReader then throws.
-            Using fileStream As Stream = System.Reflection.Assembly.GetExecutingAssembly().GetManifestResourceStream( GetType( GplApplicationRuntimeManager ).Namespace & ".NeuronChipDefaultToolbox.xml" )
+            Using fileStream As Stream = System.Reflection.Assembly.GetExecutingAssembly().GetManifestResourceStream( GetType( GplApplication ).Namespace & ".NeuronChipDefaultToolbox.xml" )
                 Using sr As New StreamReader( fileStream )
                     Return sr.ReadToEnd()
                 End Using
