@@ -111,7 +111,7 @@ Namespace UIPlatforms.ResourceViewers
         End Function
 
         Protected Overridable Sub SortResourceGridColumn()
-            If Columns.Count > 0 Then Sort(Columns(0), ListSortDirection.Ascending)
+            If Columns.Count > 0 AndAlso Columns(0).SortMode <> DataGridViewColumnSortMode.NotSortable Then Sort(Columns(0), ListSortDirection.Ascending)
         End Sub
 
         Protected Overridable Function CreateFavorite(ByVal wrapper As ResourceWrapper) As Favorite
@@ -427,7 +427,7 @@ Namespace UIPlatforms.ResourceViewers
             row.Selected = True
             Dim firstCell As DataGridViewCell = row.Cells.Cast(Of DataGridViewCell).FirstOrDefault(Function(c) c.Visible)
             If firstCell IsNot Nothing Then CurrentCell = firstCell
-            FirstDisplayedScrollingRowIndex = row.Index
+            If row.Visible Then FirstDisplayedScrollingRowIndex = row.Index
         End Sub
 
         Public Sub Activate() Implements IResourceViewer.Activate
