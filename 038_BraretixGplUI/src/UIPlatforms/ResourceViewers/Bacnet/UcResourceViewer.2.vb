@@ -21,7 +21,7 @@ Namespace UIPlatforms.ResourceViewers.Bacnet
 #End Region
 
     Protected Overrides Function InternalGetFormattedNumberValue(resourceWrapper As ResourceWrapper) As String
-      Dim smartVueResourceWrapper As Common.SmartVueModuleResourceWrapper = DirectCast(resourceWrapper, Common.SmartVueModuleResourceWrapper)
+      Dim smartVueResourceWrapper As SmartVueModuleResourceWrapper = DirectCast(resourceWrapper, SmartVueModuleResourceWrapper)
       Dim objectCount As Integer = System.Enum.GetValues(GetType(Model.Configuration.Common.SmartVueInputType)).Length
       Dim resourceDisplayName As String = Model.Configuration.ResourceManager.GetResourceDisplayName(smartVueResourceWrapper.ResourceType)
 
@@ -72,22 +72,22 @@ Namespace UIPlatforms.ResourceViewers.Bacnet
     End Sub
 
     Private Function OnGetPresentValue(resourceWrapper As ResourceWrapper) As Object
-      Dim smartVueResourceWrapper As Common.SmartVueModuleResourceWrapper = DirectCast(resourceWrapper, Common.SmartVueModuleResourceWrapper)
+      Dim smartVueResourceWrapper As SmartVueModuleResourceWrapper = DirectCast(resourceWrapper, SmartVueModuleResourceWrapper)
       Return smartVueResourceWrapper.GetPresentValue(MyBase.Application)
     End Function
 
     Private Function OnGetObjectFormat(resourceWrapper As ResourceWrapper) As Object
-      Dim smartVueResourceWrapper As Common.SmartVueModuleResourceWrapper = DirectCast(resourceWrapper, Common.SmartVueModuleResourceWrapper)
+      Dim smartVueResourceWrapper As SmartVueModuleResourceWrapper = DirectCast(resourceWrapper, SmartVueModuleResourceWrapper)
       Return smartVueResourceWrapper.GetObjectFormat()
     End Function
 
     Private Function OnGetObjectName(resourceWrapper As ResourceWrapper) As Object
-      Dim smartVueResourceWrapper As Common.SmartVueModuleResourceWrapper = DirectCast(resourceWrapper, Common.SmartVueModuleResourceWrapper)
+      Dim smartVueResourceWrapper As SmartVueModuleResourceWrapper = DirectCast(resourceWrapper, SmartVueModuleResourceWrapper)
       Return smartVueResourceWrapper.GetObjectName()
     End Function
 
     Private Sub OnSetObjectName(resourceWrapper As ResourceWrapper, value As Object)
-      Dim smartVueResourceWrapper As Common.SmartVueModuleResourceWrapper = DirectCast(resourceWrapper, Common.SmartVueModuleResourceWrapper)
+      Dim smartVueResourceWrapper As SmartVueModuleResourceWrapper = DirectCast(resourceWrapper, SmartVueModuleResourceWrapper)
       smartVueResourceWrapper.SetObjectName(CStr(value))
     End Sub
 
@@ -116,7 +116,7 @@ Namespace UIPlatforms.ResourceViewers.Bacnet
       ' one wrapper per input type it supports.
       If (MyBase.SupportedResourceTypes.Count = 1 AndAlso MyBase.SupportedResourceTypes(0) Is GetType(Model.Configuration.Bacnet.BacnetSmartVueModuleResource)) Then
         Dim result As New List(Of ResourceWrapper)()
-        For Each r As Model.Configuration.Bacnet.BacnetSmartVueModuleResource In ResourceManager.GetResources(GetType(Model.Configuration.Bacnet.BacnetSmartVueModuleResource), ViewMode = Common.ResourceViewMode.All)
+        For Each r As Model.Configuration.Bacnet.BacnetSmartVueModuleResource In ResourceManager.GetResources(GetType(Model.Configuration.Bacnet.BacnetSmartVueModuleResource), ViewMode = ResourceViewMode.All)
           result.AddRange(CreateWrappersFromResource(r, False))
         Next
         Return result
@@ -129,7 +129,7 @@ Namespace UIPlatforms.ResourceViewers.Bacnet
     ''' that.
     ''' </summary>
     Protected Overrides Function CreateResourceWrapper(resource As Model.Configuration.ResourceUsageInfo) As ResourceWrapper
-      Return New Common.SmartVueModuleResourceWrapper(resource)
+      Return New SmartVueModuleResourceWrapper(resource)
     End Function
 
     Public Overrides ReadOnly Property AutoCacheResourceWrappers() As Boolean
@@ -143,7 +143,7 @@ Namespace UIPlatforms.ResourceViewers.Bacnet
     ''' runs in every view mode. The resource must be a BacnetSmartVueModuleResource.
     ''' </summary>
     Protected Overrides Sub InternalResourceAdded(resource As Model.Configuration.ResourceUsageInfo)
-      Dim resourceWrapper As Common.SmartVueModuleResourceWrapper = DirectCast(Me.GetResourceWrapperFromResource(resource), Common.SmartVueModuleResourceWrapper)
+      Dim resourceWrapper As SmartVueModuleResourceWrapper = DirectCast(Me.GetResourceWrapperFromResource(resource), SmartVueModuleResourceWrapper)
       If (resourceWrapper Is Nothing) Then
         Dim resourceWrappers As List(Of ResourceWrapper) = CreateWrappersFromResource(DirectCast(resource, Model.Configuration.Bacnet.BacnetSmartVueModuleResource), False)
         For Each _resourceWrapper As ResourceWrapper In resourceWrappers
@@ -154,7 +154,7 @@ Namespace UIPlatforms.ResourceViewers.Bacnet
 
     Protected Overrides Sub InternalResourceRemoved(resource As Model.Configuration.ResourceUsageInfo)
       ' In All mode rows stay after a resource is removed.
-      If (MyBase.ViewMode <> Common.ResourceViewMode.All) Then
+      If (MyBase.ViewMode <> ResourceViewMode.All) Then
         RemoveWrappersFromResource(resource)
       End If
     End Sub
@@ -164,7 +164,7 @@ Namespace UIPlatforms.ResourceViewers.Bacnet
       ' After a ModelType change in UsedOnly mode, the rows are rebuilt so they again follow
       ' SupportsInputType.
       If e.PropertyName = "ModelType" Then
-        If (ViewMode = Common.ResourceViewMode.UsedOnly) Then
+        If (ViewMode = ResourceViewMode.UsedOnly) Then
           RemoveWrappersFromResource(resource)
 
           resourceWrappers = CreateWrappersFromResource(DirectCast(resource, Model.Configuration.Bacnet.BacnetSmartVueModuleResource), False)
@@ -192,7 +192,7 @@ Namespace UIPlatforms.ResourceViewers.Bacnet
         If (createAll OrElse resource.SupportsInputType(CType(inputType, Model.Configuration.Common.SmartVueInputType))) Then
           ' Called once per input type, and each result gets its own ModuleObjectType, so each
           ' call must yield a separate wrapper object.
-          Dim resourceWrapper As Common.SmartVueModuleResourceWrapper = DirectCast(Me.GetResourceWrapper(resource), Common.SmartVueModuleResourceWrapper)
+          Dim resourceWrapper As SmartVueModuleResourceWrapper = DirectCast(Me.GetResourceWrapper(resource), SmartVueModuleResourceWrapper)
           resourceWrapper.ModuleObjectType = CType(inputType, Model.Configuration.Common.SmartVueInputType)
           resourceWrappers.Add(resourceWrapper)
         End If
@@ -211,7 +211,7 @@ Namespace UIPlatforms.ResourceViewers.Bacnet
     End Sub
 
     Protected Overrides Function CreateFavorite(wrapper As ResourceWrapper) As Model.Configuration.Favorite
-      Dim smartVueWrapper As Common.SmartVueModuleResourceWrapper = DirectCast(wrapper, Common.SmartVueModuleResourceWrapper)
+      Dim smartVueWrapper As SmartVueModuleResourceWrapper = DirectCast(wrapper, SmartVueModuleResourceWrapper)
       ' The favorite stores the input type too, so it points to a single input of the module.
       Return New Model.Configuration.Bacnet.SmartVueFavorite(DirectCast(smartVueWrapper.Resource, Model.Configuration.AdvancedConfigurableResource), smartVueWrapper.ModuleObjectType)
     End Function

@@ -104,7 +104,7 @@ Namespace UIPlatforms.ResourceViewers.Bacnet
     Protected Overrides Sub InternalResourceAdded(resource As Model.Configuration.ResourceUsageInfo)
       Dim actuatorResource As Model.Configuration.Bacnet.BacnetVavActuatorResource = TryCast(resource, Model.Configuration.Bacnet.BacnetVavActuatorResource)
       If actuatorResource IsNot Nothing Then
-        If (ViewMode <> Common.ResourceViewMode.All) Then
+        If (ViewMode <> ResourceViewMode.All) Then
           actuatorResource.ActuatorPositionResource.Active = True
           MyBase.InternalResourceAdded(actuatorResource.ActuatorPositionResource)
           actuatorResource.ActuatorPositionResource.Active = False
@@ -126,7 +126,7 @@ Namespace UIPlatforms.ResourceViewers.Bacnet
       MyBase.InternalResourceRemoved(resource)
       Dim actuatorResource As Model.Configuration.Bacnet.BacnetVavActuatorResource = TryCast(resource, Model.Configuration.Bacnet.BacnetVavActuatorResource)
       If actuatorResource IsNot Nothing Then
-        If (ViewMode <> Common.ResourceViewMode.All) Then
+        If (ViewMode <> ResourceViewMode.All) Then
           MyBase.InternalResourceRemoved(actuatorResource.ActuatorPositionResource)
           MyBase.InternalResourceRemoved(actuatorResource.ActuatorCommandResource)
         End If
@@ -153,7 +153,7 @@ Namespace UIPlatforms.ResourceViewers.Bacnet
       End If
     End Sub
 
-    Protected Overrides Function IsCustomButtonVisible(button As Common.CustomButtonInfo) As Boolean
+    Protected Overrides Function IsCustomButtonVisible(button As CustomButtonInfo) As Boolean
       ' Custom buttons are hidden while debugging is active.
       Return Not Application.DebugActive
     End Function
@@ -240,7 +240,7 @@ Namespace UIPlatforms.ResourceViewers.Bacnet
       Dim resourceWrappers As List(Of ResourceWrapper) = New List(Of ResourceWrapper)()
 
       For Each resourceType As Type In Me.SupportedResourceTypes
-        For Each resource As Model.Configuration.ResourceUsageInfo In ResourceManager.GetResources(resourceType, Me.ViewMode = Common.ResourceViewMode.All)
+        For Each resource As Model.Configuration.ResourceUsageInfo In ResourceManager.GetResources(resourceType, Me.ViewMode = ResourceViewMode.All)
           If TypeOf resource Is Model.Configuration.Bacnet.BacnetVavActuatorResource Then
             resourceWrappers.Add(Me.GetResourceWrapper(DirectCast(resource, Model.Configuration.Bacnet.BacnetVavActuatorResource).ActuatorPositionResource))
             resourceWrappers.Add(Me.GetResourceWrapper(DirectCast(resource, Model.Configuration.Bacnet.BacnetVavActuatorResource).ActuatorCommandResource))
