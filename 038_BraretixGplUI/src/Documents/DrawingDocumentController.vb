@@ -53,7 +53,7 @@ Public Class DrawingDocumentController
         End Set
     End Property
 
-    Public Property SelectedObjects As Object()
+    Public Property SelectedObjects As Object() Implements ISelectableObjects.SelectedObjects
         Get
             Return m_SelectedObjects
         End Get
@@ -195,7 +195,7 @@ Public Class DrawingDocumentController
 
 #Region " Public Events "
 
-    Public Event SelectedObjectsChanged As ISelectableObjects.SelectedObjectsChangedEventHandler
+    Public Event SelectedObjectsChanged As ISelectableObjects.SelectedObjectsChangedEventHandler Implements ISelectableObjects.SelectedObjectsChanged
 
     Public Delegate Sub BatchUpdateStartedEventHandler(ByVal sender As Object, ByVal e As EventArgs)
     Public Event BatchUpdateStarted As BatchUpdateStartedEventHandler

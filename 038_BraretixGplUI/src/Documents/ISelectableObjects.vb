@@ -7,8 +7,10 @@ Namespace Documents
 Public Interface ISelectableObjects
     Sub DeleteSelectedObjects()
     Sub SelectAll()
+    Property SelectedObjects As Object()
+    Event SelectedObjectsChanged As SelectedObjectsChangedEventHandler
     ''' <summary>
-    ''' Only the handler signature is declared; the interface declares no event.
+    ''' The handler of SelectedObjectsChanged.
     ''' </summary>
     Delegate Sub SelectedObjectsChangedEventHandler(ByVal sender As Object, ByVal e As EventArgs)
 End Interface

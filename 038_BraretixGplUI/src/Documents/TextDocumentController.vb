@@ -17,7 +17,7 @@ Namespace Documents
     ''' <summary>
     ''' Selection changed.
     ''' </summary>
-    Public Event SelectedObjectsChanged As ISelectableObjects.SelectedObjectsChangedEventHandler
+    Public Event SelectedObjectsChanged As ISelectableObjects.SelectedObjectsChangedEventHandler Implements ISelectableObjects.SelectedObjectsChanged
 
     ''' <summary>Store the active view to display the document.</summary>
     Private m_View As ITextDocumentView
@@ -212,7 +212,7 @@ Namespace Documents
     ''' <summary>
     ''' Each read returns a new empty array; assignments are ignored.
     ''' </summary>
-    Public Property SelectedObjects As Object()
+    Public Property SelectedObjects As Object() Implements ISelectableObjects.SelectedObjects
       Get
         ' Text doc never supports any selection
         Return New Object() {}
