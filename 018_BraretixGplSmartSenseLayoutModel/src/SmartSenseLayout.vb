@@ -22,7 +22,7 @@ Public MustInherit Class SmartSenseLayout
 
 #Region " Properties "
 
-    <XmlRepresentation(XmlRepresentation.Attribute)>
+    <XmlRepresentation(XmlRepresentation.AsAttribute)>
     Public Overrides ReadOnly Property Name As GenericProperty(Of String)
         Get
             Return MyBase.Name

@@ -38,7 +38,7 @@ Public MustInherit Class SmartSenseLayoutComponent
     ''' <summary>
     ''' The override only adds the attribute marker. The value still comes from the base class.
     ''' </summary>
-    <XmlRepresentation(XmlRepresentation.Attribute)>
+    <XmlRepresentation(XmlRepresentation.AsAttribute)>
     Public Overrides ReadOnly Property Name As GenericProperty(Of String)
         Get
             Return MyBase.Name

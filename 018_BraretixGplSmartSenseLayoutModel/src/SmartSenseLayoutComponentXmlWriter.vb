@@ -33,7 +33,7 @@ Public Class SmartSenseLayoutComponentXmlWriter
         ' Only container values are flattened. Marked simple values such as Name go to the
         ' base writer.
         If representation IsNot Nothing AndAlso
-           representation.Representation = XmlRepresentation.Attribute AndAlso
+           representation.Representation = XmlRepresentation.AsAttribute AndAlso
            TypeOf prop.Value Is IObjectPropertyContainer Then
             Me.WriteContainerToXmlNodeAsPropertyAttributes(DirectCast(prop.Value, IObjectPropertyContainer), prop, node)
         Else

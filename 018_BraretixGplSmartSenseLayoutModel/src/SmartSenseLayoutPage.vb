@@ -27,7 +27,7 @@ Public Class SmartSenseLayoutPage
 #Region "Properties"
 
     ' Timeout
-    <XmlRepresentation(XmlRepresentation.Element)>
+    <XmlRepresentation(XmlRepresentation.AsElement)>
     Public ReadOnly Property Timeout As GenericProperty(Of Integer)
         Get
             Return _TimeoutProp
@@ -36,7 +36,7 @@ Public Class SmartSenseLayoutPage
     Private _TimeoutProp As GenericProperty(Of Integer)
 
     ' TimeoutPage
-    <XmlRepresentation(XmlRepresentation.Element)>
+    <XmlRepresentation(XmlRepresentation.AsElement)>
     Public ReadOnly Property TimeoutPage As GenericProperty(Of SmartSenseLayoutPageReference)
         Get
             Return _TimeoutPageProp
@@ -45,7 +45,7 @@ Public Class SmartSenseLayoutPage
     Private _TimeoutPageProp As GenericProperty(Of SmartSenseLayoutPageReference)
 
     ' PreviousPage
-    <XmlRepresentation(XmlRepresentation.Element)>
+    <XmlRepresentation(XmlRepresentation.AsElement)>
     Public ReadOnly Property PreviousPage As GenericProperty(Of SmartSenseLayoutPageReference)
         Get
             Return _PreviousPageProp
@@ -54,7 +54,7 @@ Public Class SmartSenseLayoutPage
     Private _PreviousPageProp As GenericProperty(Of SmartSenseLayoutPageReference)
 
     ' NextPage
-    <XmlRepresentation(XmlRepresentation.Element)>
+    <XmlRepresentation(XmlRepresentation.AsElement)>
     Public ReadOnly Property NextPage As GenericProperty(Of SmartSenseLayoutPageReference)
         Get
             Return _NextPageProp

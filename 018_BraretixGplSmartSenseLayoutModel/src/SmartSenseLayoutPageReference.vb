@@ -27,7 +27,7 @@ Public Class SmartSenseLayoutPageReference
         End Get
     End Property
 
-    <XmlRepresentation(XmlRepresentation.Attribute)>
+    <XmlRepresentation(XmlRepresentation.AsAttribute)>
     ReadOnly Property PageId As GenericProperty(Of Integer)
         Get
             Return Me.m_PageIdProp

@@ -36,7 +36,7 @@ Public Class SmartSenseLayoutPageViewer
     End Property
 
     ' RequestedWidth
-    <XmlRepresentation(XmlRepresentation.Element)>
+    <XmlRepresentation(XmlRepresentation.AsElement)>
     Public ReadOnly Property RequestedWidth As GenericProperty(Of SmartSenseLayoutExtent) Implements Layout.Model.ISmartSenseLayoutExtentsRequestable.RequestedWidth
         Get
             Return _RequestedWidthProp
@@ -45,7 +45,7 @@ Public Class SmartSenseLayoutPageViewer
     Private _RequestedWidthProp As GenericProperty(Of SmartSenseLayoutExtent)
 
     ' RequestedHeight
-    <XmlRepresentation(XmlRepresentation.Element)>
+    <XmlRepresentation(XmlRepresentation.AsElement)>
     Public ReadOnly Property RequestedHeight As GenericProperty(Of SmartSenseLayoutExtent) Implements Layout.Model.ISmartSenseLayoutExtentsRequestable.RequestedHeight
         Get
             Return _RequestedHeightProp
@@ -54,7 +54,7 @@ Public Class SmartSenseLayoutPageViewer
     Private _RequestedHeightProp As GenericProperty(Of SmartSenseLayoutExtent)
 
     ' RequestedMargins
-    <XmlRepresentation(XmlRepresentation.Element)>
+    <XmlRepresentation(XmlRepresentation.AsElement)>
     Public ReadOnly Property RequestedMargins As GenericProperty(Of SmartSenseLayoutMargins) Implements Layout.Model.ISmartSenseLayoutExtentsRequestable.RequestedMargins
         Get
             Return _RequestedMarginsProp
@@ -63,8 +63,8 @@ Public Class SmartSenseLayoutPageViewer
     Private _RequestedMarginsProp As GenericProperty(Of SmartSenseLayoutMargins)
 
     ' NavigationMode
-    <XmlRepresentation(XmlRepresentation.Element)>
-    <ValueRepresentation(ValueRepresentation.Attribute)>
+    <XmlRepresentation(XmlRepresentation.AsElement)>
+    <ValueRepresentation(ValueRepresentation.AsString)>
     Public ReadOnly Property NavigationMode As GenericProperty(Of SmartSenseLayoutPageViewerNavigationMode)
         Get
             Return _NavigationModeProp
@@ -73,7 +73,7 @@ Public Class SmartSenseLayoutPageViewer
     Private _NavigationModeProp As GenericProperty(Of SmartSenseLayoutPageViewerNavigationMode)
 
     ' DefaultPage
-    <XmlRepresentation(XmlRepresentation.Element)>
+    <XmlRepresentation(XmlRepresentation.AsElement)>
     Public ReadOnly Property DefaultPage As GenericProperty(Of SmartSenseLayoutPageReference)
         Get
             Return _DefaultPageProp
@@ -82,7 +82,7 @@ Public Class SmartSenseLayoutPageViewer
     Private _DefaultPageProp As GenericProperty(Of SmartSenseLayoutPageReference)
 
     ' DefaultTimeout
-    <XmlRepresentation(XmlRepresentation.Element)>
+    <XmlRepresentation(XmlRepresentation.AsElement)>
     Public ReadOnly Property DefaultTimeout As GenericProperty(Of Integer)
         Get
             Return _DefaultTimeoutProp

@@ -39,14 +39,14 @@ Public Class SmartSenseLayoutParameters
     ''' SmartSenseLayoutXmlWriter writes the parameters into the Layout element itself, not into
     ''' a child element.
     ''' </summary>
-    <XmlRepresentation(XmlRepresentation.Attribute)>
+    <XmlRepresentation(XmlRepresentation.AsAttribute)>
     ReadOnly Property Width As GenericProperty(Of Integer)
         Get
             Return Me.m_WidthProp
         End Get
     End Property
 
-    <XmlRepresentation(XmlRepresentation.Attribute)>
+    <XmlRepresentation(XmlRepresentation.AsAttribute)>
     ReadOnly Property Height As GenericProperty(Of Integer)
         Get
             Return Me.m_HeightProp

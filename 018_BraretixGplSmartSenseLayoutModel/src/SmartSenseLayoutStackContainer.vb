@@ -27,7 +27,7 @@ Public Class SmartSenseLayoutStackContainer
 #Region "Properties"
 
     ' RequestedWidth
-    <XmlRepresentation(XmlRepresentation.Element)>
+    <XmlRepresentation(XmlRepresentation.AsElement)>
     Public ReadOnly Property RequestedWidth As GenericProperty(Of SmartSenseLayoutExtent) Implements Layout.Model.ISmartSenseLayoutExtentsRequestable.RequestedWidth
         Get
             Return _RequestedWidthProp
@@ -36,7 +36,7 @@ Public Class SmartSenseLayoutStackContainer
     Private _RequestedWidthProp As GenericProperty(Of SmartSenseLayoutExtent)
 
     ' RequestedHeight
-    <XmlRepresentation(XmlRepresentation.Element)>
+    <XmlRepresentation(XmlRepresentation.AsElement)>
     Public ReadOnly Property RequestedHeight As GenericProperty(Of SmartSenseLayoutExtent) Implements Layout.Model.ISmartSenseLayoutExtentsRequestable.RequestedHeight
         Get
             Return _RequestedHeightProp
@@ -45,7 +45,7 @@ Public Class SmartSenseLayoutStackContainer
     Private _RequestedHeightProp As GenericProperty(Of SmartSenseLayoutExtent)
 
     ' RequestedMargins
-    <XmlRepresentation(XmlRepresentation.Element)>
+    <XmlRepresentation(XmlRepresentation.AsElement)>
     Public ReadOnly Property RequestedMargins As GenericProperty(Of SmartSenseLayoutMargins) Implements Layout.Model.ISmartSenseLayoutExtentsRequestable.RequestedMargins
         Get
             Return _RequestedMarginsProp
@@ -54,8 +54,8 @@ Public Class SmartSenseLayoutStackContainer
     Private _RequestedMarginsProp As GenericProperty(Of SmartSenseLayoutMargins)
 
     ' Orientation
-    <XmlRepresentation(XmlRepresentation.Element)>
-    <ValueRepresentation(ValueRepresentation.Attribute)>
+    <XmlRepresentation(XmlRepresentation.AsElement)>
+    <ValueRepresentation(ValueRepresentation.AsString)>
     Public ReadOnly Property Orientation As GenericProperty(Of SmartSenseLayoutStackContainerOrientation)
         Get
             Return _OrientationProp

@@ -75,7 +75,7 @@ Public Class SmartSenseLayoutXmlWriter
     ''' <summary>
     ''' Override this method to transform some composite properties/category into attributes.
     ''' </summary>
-    Protected Overrides Sub WritePropertyToXmlNode(prop As ObjectProperty, node As Xml.XmlNode)
+    Protected Overrides Sub WritePropertyToXmlNode(prop As ObjectProperty, node As System.Xml.XmlNode)
         ' A set Parameters value is written straight into the layout node. A Nothing value
         ' falls through to the base writer.
         If 1 = If(prop Is Me.ObjectToWrite.Parameters AndAlso Me.ObjectToWrite.Parameters.Value IsNot Nothing, 1, 0) Then
