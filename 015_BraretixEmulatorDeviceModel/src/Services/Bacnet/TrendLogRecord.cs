@@ -19,7 +19,7 @@ namespace Braretix.Emulator.Device.Model.Services.Bacnet
         private List<StatusFlags> m_StatusFlags = new List<StatusFlags>();
         private uint m_SequenceNumber;
         private TrendLogRecordType m_RecordType;
-        private DateTime m_TimeStamp;
+        private System.DateTime m_TimeStamp;
         private float m_Value;
 
         /// <summary>
@@ -46,7 +46,7 @@ namespace Braretix.Emulator.Device.Model.Services.Bacnet
         /// </summary>
         [JsonProperty("timeStamp", Order = 2)]
         [JsonConverter(typeof(UnixDateTimeConverter))]
-        public DateTime TimeStamp { get => m_TimeStamp; set => m_TimeStamp = value; }
+        public System.DateTime TimeStamp { get => m_TimeStamp; set => m_TimeStamp = value; }
 
         /// <summary>
         /// Value
