@@ -105,6 +105,16 @@ Public Class NeuronChipProjectCodeCompiler
         Return New NeuronChipCompositeBlockCodeCompiler(CType(Platform, Platforms.NeuronChip.NeuronChipPlatform))
     End Function
 
+    Protected Overrides Sub GenerateRestartInstruction(intoOutput As StackBasedOutput)
+        If intoOutput.FirstCodeInstruction Is Nothing Then
+            intoOutput.AddCodeInstruction(CreateInstruction(InstructionCode.NoOperation, "Nothing to do, so place a NOP to allow the restart instruction to jump somewhere."))
+        End If
+
+        Dim restart As Instruction = CreateBranchInstruction(InstructionCode.Branch, "Restart the program", intoOutput.FirstCodeInstruction)
+        restart.IsRestartInstruction = True
+        intoOutput.AddCodeInstruction(restart)
+    End Sub
+
     Protected Overrides Function CreateCompilationOutput(document As IDrawingDocument) As StackBasedOutput
         Return New NeuronChipOutput(document, Me)
     End Function

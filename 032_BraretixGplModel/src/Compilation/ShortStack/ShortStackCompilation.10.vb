@@ -13,7 +13,7 @@ Namespace Compilation.ShortStack
 		''' Both generators add their instructions to m_Compiler.Output. This field must be set
 		''' before either runs, or the first access throws a NullReferenceException.
 		''' </summary>
-		Private m_Compiler As StackBasedCodeCompiler
+		' m_Compiler is declared in ShortStackCompilation.vb
 
 #Region "Shortstack Mobile specific blocks"
 

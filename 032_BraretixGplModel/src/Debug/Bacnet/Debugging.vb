@@ -18,7 +18,7 @@ Namespace Debug.Bacnet
     ''' message every 5 seconds. That resend is also how the adapted loop count reaches the device.
     ''' </summary>
     Public Class BacnetDebugger
-        Inherits StackBasedDebugger
+        Inherits StackBased.StackBasedDebugger
 
         Private Const StartDebugCode As Integer = 255
         Private Const StopDebugCode As Integer = 0

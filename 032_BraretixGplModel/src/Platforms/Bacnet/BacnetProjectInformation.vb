@@ -63,11 +63,11 @@ Namespace Platforms.Bacnet
             End Get
         End Property
 
-        Public Overrides Property BackupDate As DateTime
+        Public Overrides Property BackupDate As Date
             Get
                 Return m_BackupDate
             End Get
-            Set(value As DateTime)
+            Set(value As Date)
                 m_BackupDate = value
                 m_BackupInfoChanged = True
             End Set
@@ -93,11 +93,11 @@ Namespace Platforms.Bacnet
             End Set
         End Property
 
-        Public Overrides Property CompilationDate As DateTime
+        Public Overrides Property CompilationDate As Date
             Get
                 Return m_CompilationDate
             End Get
-            Set(value As DateTime)
+            Set(value As Date)
                 m_CompilationDate = value
                 m_CompilationInfoChanged = True
             End Set
@@ -271,13 +271,13 @@ Namespace Platforms.Bacnet
 
                         ' Groups edited locally keep their local values.
                         If Not m_BackupInfoChanged Then
-                            m_BackupDate = DateTime.FromBinary(CType(XmlTools.GetElementValue("BD", infoNode), Int64))
+                            m_BackupDate = Date.FromBinary(CType(XmlTools.GetElementValue("BD", infoNode), Int64))
                             m_BackupUser = XmlTools.GetElementValue("BU", infoNode)
                             m_BackupComputerName = XmlTools.GetElementValue("BC", infoNode)
                         End If
 
                         If Not m_CompilationInfoChanged Then
-                            m_CompilationDate = DateTime.FromBinary(CType(XmlTools.GetElementValue("CD", infoNode), Int64))
+                            m_CompilationDate = Date.FromBinary(CType(XmlTools.GetElementValue("CD", infoNode), Int64))
                             m_CompilationUser = XmlTools.GetElementValue("CU", infoNode)
                             m_CompilationComputerName = XmlTools.GetElementValue("CC", infoNode)
                         End If

@@ -26,7 +26,7 @@ Namespace Platforms.ShortStack
         ''' and no log is written.
         ''' </summary>
         Public Sub BuildCompressedXmlDeviceTemplate(ByVal programId As String, ByVal xdtFilePath As String, ByVal gfxFilePath As String, ByVal internalFileName As String, ByVal trackingChanges As Boolean)
-            Dim xifManager As XifManager = Me.LoadXmlTemplate(programId, xdtFilePath)
+            Dim xifManager As Xif.XifManager = Me.LoadXmlTemplate(programId, xdtFilePath)
             ' The log sits beside the template, e.g. a.Xdt gives a.log.
             Dim logFilePath As String = System.IO.Path.ChangeExtension(xdtFilePath, "log")
             Dim project As Project = Me.LoadProject(programId, gfxFilePath)
@@ -42,7 +42,7 @@ Namespace Platforms.ShortStack
         ''' Repackages the stored template for the program id without applying any project values.
         ''' </summary>
         Public Sub BuildCompressedXmlDeviceTemplate(ByVal programId As String, ByVal xdtFilePath As String, ByVal internalFileName As String)
-            Dim xifManager As XifManager = Me.LoadXmlTemplate(programId, xdtFilePath)
+            Dim xifManager As Xif.XifManager = Me.LoadXmlTemplate(programId, xdtFilePath)
             Me.SaveCompressedDeviceTemplate(xifManager, xdtFilePath, internalFileName)
         End Sub
 
@@ -74,7 +74,7 @@ Namespace Platforms.ShortStack
             Return True
         End Function
 
-        Private Function SaveCompressedDeviceTemplate(ByVal xifManager As XifManager, ByVal fileName As String, ByVal internalName As String) As Boolean
+        Private Function SaveCompressedDeviceTemplate(ByVal xifManager As Xif.XifManager, ByVal fileName As String, ByVal internalName As String) As Boolean
             Dim result As Boolean = False
 
             Dim builder As New Xif.XmlTemplateBuilder
@@ -235,7 +235,7 @@ Namespace Platforms.ShortStack
         ''' shown in a message box and skipped; a format failure or any other error is logged and
         ''' rethrown, stopping the update.
         ''' </summary>
-        Private Function UpdateData(ByVal project As Project, ByVal xifManager As XifManager, ByVal dic As SortedDictionary(Of String, String)) As Boolean
+        Private Function UpdateData(ByVal project As Project, ByVal xifManager As Xif.XifManager, ByVal dic As SortedDictionary(Of String, String)) As Boolean
             Dim result As Boolean = False
 
 #Region "Configuration Properties"
@@ -281,7 +281,7 @@ Namespace Platforms.ShortStack
             Return result
         End Function
 
-        Private Function LoadXmlTemplate(ByVal programId As String, ByVal xifFilePath As String) As XifManager
+        Private Function LoadXmlTemplate(ByVal programId As String, ByVal xifFilePath As String) As Xif.XifManager
             Dim xifManager As Xif.XifManager = Nothing
             Dim xmlTemplate As String = String.Empty
             Try

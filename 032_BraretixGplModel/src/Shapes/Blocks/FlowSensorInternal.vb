@@ -8,7 +8,7 @@ Namespace Shapes.Blocks
     ''' <remarks></remarks>
     <Serializable(), SinglePlatformRequirementAttribute("Debug"), SinglePlatformRequirementAttribute("Lon"), SinglePlatformRequirementAttribute("VAV")> Public Class FlowSensorInternal
         Inherits Block
-        Implements ISelfResourceManageable
+        Implements ISelfResourceManageable, ILimitedResource
 
 #Region " Block Base Overrides "
 
@@ -25,7 +25,7 @@ Namespace Shapes.Blocks
         End Property
 
         <System.ComponentModel.Browsable(False)>
-        Public ReadOnly Property ResourceType As System.Type Implements ISelfResourceManageable.ResourceType
+        Public ReadOnly Property ResourceType As System.Type Implements ILimitedResource.ResourceType
             Get
                 ' The resource type counted against this block's Index.
                 Return GetType(NeuronChipVavFlowSensorResource)
@@ -33,13 +33,13 @@ Namespace Shapes.Blocks
         End Property
 
         <System.ComponentModel.Browsable(False)>
-        Public ReadOnly Property IndexProperty() As LimitedResourceProperty
+        Public ReadOnly Property IndexProperty() As LimitedResourceProperty Implements ILimitedResource.IndexProperty
             Get
                 Return CType(Properties("Index"), LimitedResourceProperty)
             End Get
         End Property
 
-        <DCDescription("FlowSensorInternal_Index_DescriptionAttribute"), DCCategory("General_CategoryAttribute_Design"), ComponentModel.DefaultValue(0)> Public Property Index() As Integer
+        <DCDescription("FlowSensorInternal_Index_DescriptionAttribute"), DCCategory("General_CategoryAttribute_Design"), ComponentModel.DefaultValue(0)> Public Property Index() As Integer Implements ILimitedResource.Index
             Get
                 Return CInt(IndexProperty.Value)
             End Get

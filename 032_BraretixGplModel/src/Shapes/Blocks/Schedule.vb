@@ -61,7 +61,7 @@ Namespace Shapes.Blocks
             End Set
         End Property
 
-        <System.ComponentModel.Browsable(False)> Public ReadOnly Property ResourceType() As System.Type Implements ISelfResourceManageable.ResourceType
+        <System.ComponentModel.Browsable(False)> Public ReadOnly Property ResourceType() As System.Type Implements ILimitedResource.ResourceType
             Get
                 Return GetType(NeuronChipSchedule)
             End Get

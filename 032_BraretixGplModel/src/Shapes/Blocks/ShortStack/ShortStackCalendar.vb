@@ -18,7 +18,7 @@ Namespace Shapes.Blocks.ShortStack
     Public Class ShortStackCalendar
         Inherits Block
         Implements ISelfResourceManageable
-        Implements ILimitedResource(Of ShortStackCalendarResource)
+        Implements ILimitedResource
 
         ''' <summary>Specifies whether resource management is enabled for this shape.</summary>
         <NonSerialized()> _
@@ -62,7 +62,7 @@ Namespace Shapes.Blocks.ShortStack
 
         <Description("The index of the calendar."), _
         DCCategory("General_CategoryAttribute_Design"), DefaultValue(0)> _
-        Public Property Index() As Integer Implements ILimitedResource(Of ShortStackCalendarResource).Index
+        Public Property Index() As Integer Implements ILimitedResource.Index
             Get
                 Return CType(Me.IndexProperty.Value, Integer)
             End Get
@@ -72,7 +72,7 @@ Namespace Shapes.Blocks.ShortStack
         End Property
 
         <Browsable(False)>
-        Public ReadOnly Property IndexProperty() As LimitedResourceProperty Implements ILimitedResource(Of ShortStackCalendarResource).IndexProperty
+        Public ReadOnly Property IndexProperty() As LimitedResourceProperty Implements ILimitedResource.IndexProperty
             Get
                 Return CType(Me.Properties("Index"), LimitedResourceProperty)
             End Get

@@ -15,7 +15,7 @@ Namespace Shapes.Blocks.ShortStack
     Public Class ShortStackSchedule
         Inherits Block
         Implements ISelfResourceManageable
-        Implements ILimitedResource(Of ShortStackScheduleResource)
+        Implements ILimitedResource
 
         ''' <summary>Specifies whether resource management is enabled for this shape.</summary>
         <NonSerialized()>
@@ -35,7 +35,7 @@ Namespace Shapes.Blocks.ShortStack
         End Property
 
         <Description("The index of the schedule."), DCCategory("General_CategoryAttribute_Design"), DefaultValue(0)>
-        Public Property Index As Integer Implements ILimitedResource(Of ShortStackScheduleResource).Index
+        Public Property Index As Integer Implements ILimitedResource.Index
             Get
                 Return CType(Me.IndexProperty.Value, Integer)
             End Get
@@ -55,7 +55,7 @@ Namespace Shapes.Blocks.ShortStack
         End Property
 
         <Browsable(False)>
-        Public ReadOnly Property IndexProperty() As LimitedResourceProperty Implements ILimitedResource(Of ShortStackScheduleResource).IndexProperty
+        Public ReadOnly Property IndexProperty() As LimitedResourceProperty Implements ILimitedResource.IndexProperty
             Get
                 Return CType(Me.Properties("Index"), LimitedResourceProperty)
             End Get
