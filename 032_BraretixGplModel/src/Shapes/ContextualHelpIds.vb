@@ -31,6 +31,11 @@ Namespace Shapes
     Public Const BacnetSmartVueConditionSelector As Integer = 0
     Public Const BacnetSmartVueRegisterSelector As Integer = 0
     Public Const LightOutput As Integer = 0
+    Public Const SmartStages As Integer = 0
+  End Class
+
+  Public NotInheritable Class ContextualHelpTopicId
+    Public Const ShortStackDiffPressure As Integer = 0
   End Class
 
   Public NotInheritable Class HelpTopics

@@ -15,7 +15,7 @@ Namespace Shapes.Blocks
         Protected Overrides Function InternalGetImage() As Image
             Return Shape.GetBlockImage("ColorBlock")
         End Function
-        Public Overrides ReadOnly Property Category As IBlock.BlockCategory = IBlock.BlockCategory.General
+        Public Overrides ReadOnly Property Category As BlockCategory = BlockCategory.General
 
         Public Sub New()
             MyBase.New

@@ -19,7 +19,7 @@ Namespace Shapes.Blocks
       Return GetBlockImage("CountDown")
     End Function
 
-    Public Overrides ReadOnly Property Category() As Braretix.Gpl.Model.Shapes.BlockCategory
+    Public Overrides ReadOnly Property Category() As BlockCategory
       Get
         Return BlockCategory.General
       End Get
@@ -48,7 +48,7 @@ Namespace Shapes.Blocks
         Return CInt(Me.PersistentValueIndexProperty.Value)
       End Get
     End Property
-    Private Property ResourceManagementEnabled() As Boolean Implements Interfaces.ISelfResourceManageable.ResourceManagementEnabled
+    Private Property ResourceManagementEnabled() As Boolean Implements ISelfResourceManageable.ResourceManagementEnabled
       Get
         Return Me.m_ResourceManagementEnabled
       End Get
@@ -302,7 +302,7 @@ Namespace Shapes.Blocks
       clonedShape.Persist = Me.Persist
       Return clonedShape
     End Function
-    Protected Overrides Sub OnPropertyChanged(ByVal prop As Braretix.Gpl.Model.ShapeProperty, ByVal oldValue As Object, ByVal newValue As Object)
+    Protected Overrides Sub OnPropertyChanged(ByVal prop As ShapeProperty, ByVal oldValue As Object, ByVal newValue As Object)
       ' Only a CountType change affects the constants. Other properties go straight to the base
       ' handler.
       If Object.ReferenceEquals(prop, Me.CountTypeProperty) Then

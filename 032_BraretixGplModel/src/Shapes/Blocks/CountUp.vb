@@ -52,7 +52,7 @@ Namespace Shapes.Blocks
     <Browsable(False)>
     <DefaultValue(False)>
     <CompilationTrigger()>
-    Public Property Persist As Boolean Implements ISerializableValue.Enabled
+    Public Property Persist As Boolean Implements IPersistentValue.Persist
         Get
             Return PersistentValueIndexProperty.Enabled
         End Get
@@ -299,7 +299,7 @@ Namespace Shapes.Blocks
         Return x
     End Function
 
-    Protected Overrides Sub OnPropertyChanged(prop As Configuration.ShapeProperty, oldValue As Object, newValue As Object)
+    Protected Overrides Sub OnPropertyChanged(prop As ShapeProperty, oldValue As Object, newValue As Object)
         If prop Is CountTypeProperty Then
             ' The constants are updated before the base notification runs.
             AssignConstantValues()

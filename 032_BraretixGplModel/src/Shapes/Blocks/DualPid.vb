@@ -64,7 +64,7 @@ Namespace Shapes.Blocks
             Return BlockCategory.General
         End Get
     End Property
-    Public ReadOnly Property IndexProperty As LimitedResourceProperty
+    Public ReadOnly Property IndexProperty As LimitedResourceProperty Implements ILimitedResource.IndexProperty
         Get
             Return Me.Properties("Index")
         End Get

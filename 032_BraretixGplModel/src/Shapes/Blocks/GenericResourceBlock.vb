@@ -34,13 +34,13 @@ Namespace Shapes.Blocks
         ''' Inheriting blocks must indicate the type of data that will enter and exit their Input and Output ports.
         ''' </summary>
         <Browsable(False)>
-        Public MustOverride ReadOnly Property InputMemoryElement As Integer Implements IGenericBlock.InputMemoryElement
+        Public MustOverride ReadOnly Property InputMemoryElement As Integer
 
         ''' <summary>
         ''' Same contract as InputMemoryElement, applied to the data leaving the Output port.
         ''' </summary>
         <Browsable(False)>
-        Public MustOverride ReadOnly Property OutputMemoryElement As Integer Implements IGenericBlock.OutputMemoryElement
+        Public MustOverride ReadOnly Property OutputMemoryElement As Integer
 
         ''' <summary>
         ''' Accessor to the input port that specifies the index of the Input or Output of types float, Boolean or Integer.
@@ -78,7 +78,7 @@ Namespace Shapes.Blocks
         ''' NOTE: will not contain any input that a GenericBlock is allowed to disconnect.
         ''' </summary>
         <Browsable(False)>
-        Public Property ListOfInputsNotNeedingIndex As List(Of InputPort) Implements IGenericBlock.ListOfInputsNotNeedingIndex
+        Public Property ListOfInputsNotNeedingIndex As List(Of InputPort)
             Get
                 ' The backing field is NonSerialized and no constructor assigns it. This returns
                 ' Nothing on a new or deserialized block until a caller sets a list.

@@ -350,7 +350,7 @@ Namespace Shapes.Blocks
 
 #Region "On Property Changed"
 
-        Protected Overrides Sub OnPropertyChanged(ByVal prop As Braretix.Gpl.Model.ShapeProperty, ByVal oldValue As Object, ByVal newValue As Object)
+        Protected Overrides Sub OnPropertyChanged(ByVal prop As ShapeProperty, ByVal oldValue As Object, ByVal newValue As Object)
             ' A different index can point to a resource with different fan-in or high/low select
             ' abilities, so port availability is checked again before the base handles the change.
             If prop Is Me.IndexProperty Then

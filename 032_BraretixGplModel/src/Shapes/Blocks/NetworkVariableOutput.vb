@@ -17,7 +17,7 @@ Namespace Shapes.Blocks
     ''' </summary>
     ''' <remarks></remarks>
     <Serializable()> _
-    <Braretix.Shared.Tools.ContextualHelp(137)> _
+    <ContextualHelp(137)> _
     Public Class NetworkVariableOutput
         Inherits NetworkVariable
 

@@ -13,7 +13,7 @@ Namespace Shapes.Blocks
    ''' </summary>
    '''
    <Serializable()> _
-   <ContextualHelp(Resources.DesignIDMapping.SmartStages)> _
+   <ContextualHelp(ContextualHelpIDs.SmartStages)> _
    Public Class SmartStages
       Inherits CompositeBlock
       Implements ISelfResourceManageable
@@ -1456,7 +1456,7 @@ Namespace Shapes.Blocks
          Return clonedBlock
       End Function
 
-      Protected Overrides Sub OnPropertyChanged(ByVal prop As Attributes.ShapeProperty, ByVal oldValue As Object, ByVal newValue As Object)
+      Protected Overrides Sub OnPropertyChanged(ByVal prop As ShapeProperty, ByVal oldValue As Object, ByVal newValue As Object)
          ' The block state is taken before any rebuild and put back afterwards, so whatever
          ' BlockState holds is carried across the clearing of Shapes and OutputPorts.
          Dim state As New BlockState(Me)

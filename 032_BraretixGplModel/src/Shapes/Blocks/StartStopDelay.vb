@@ -14,7 +14,7 @@ Namespace Shapes.Blocks
     ''' the time left in the same unit.
     ''' </summary>
     <Serializable()> _
-    <Braretix.Shared.Tools.ContextualHelp(174)> _
+    <ContextualHelp(174)> _
     Public Class StartStopDelay
         Inherits CompositeBlock
         Implements ISelfResourceManageable

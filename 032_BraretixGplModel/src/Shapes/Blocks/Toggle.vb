@@ -45,8 +45,8 @@ Namespace Shapes.Blocks
 
         <ComponentModel.Browsable(False)> _
         <ComponentModel.DefaultValue(False)> _
-        <extension.CompilationTrigger()> _
-        Public Property Persist() As Boolean
+        <CompilationTrigger()> _
+        Public Property Persist() As Boolean Implements IPersistentValue.Persist
             Get
                 ' Persist has no field of its own. It reads and writes the Enabled flag of the
                 ' PersistentValueIndex property.

@@ -17,10 +17,10 @@ Namespace Shapes.Blocks.Bacnet
   ''' hardware outputs.
   ''' </summary>
   <Serializable()>
-  <Braretix.Gpl.Model.SinglePlatformRequirement("Bacnet"), _
-  Braretix.Gpl.Model.SinglePlatformRequirement("Template:HardwareOutput"), ContextualHelp(1022)> _
+  <SinglePlatformRequirement("Bacnet"), _
+  SinglePlatformRequirement("Template:HardwareOutput"), ContextualHelp(1022)> _
   Public Class BacnetFloatingOutput
-    Inherits Braretix.Gpl.Model.Blocks.Block
+    Inherits Block
     Implements ISelfResourceManageable
     Implements ILimitedResource
     Implements IResourceDrivenContent
@@ -78,7 +78,7 @@ Namespace Shapes.Blocks.Bacnet
     End Property
 
     <Browsable(False)>
-    Public Property Index As Integer
+    Public Property Index As Integer Implements ILimitedResource.Index
       Get
         Return CInt(IndexProperty.Value)
       End Get
@@ -196,7 +196,7 @@ Namespace Shapes.Blocks.Bacnet
     End Property
 
     <Browsable(False)>
-    Public ReadOnly Property UseDynamicPortCreation As Boolean
+    Public ReadOnly Property UseDynamicPortCreation As Boolean Implements IDynamicIOBlock.UseDynamicPortCreation
       Get
         ' The port set is fixed by CreatePorts; unused ports are hidden, not removed.
         Return False
@@ -354,7 +354,7 @@ Namespace Shapes.Blocks.Bacnet
     End Sub
 
 
-    Protected Overrides Sub OnPortFormatChanged(e As Braretix.Gpl.Model.Events.PortFormatChangedEventArgs)
+    Protected Overrides Sub OnPortFormatChanged(e As PortFormatChangedEventArgs)
       ' The base handler runs first; after it, the Close and Open port formats are mirrored onto
       ' the matching hardware outputs.
       MyBase.OnPortFormatChanged(e)
@@ -367,7 +367,7 @@ Namespace Shapes.Blocks.Bacnet
 
     End Sub
 
-    Private Sub ChangeCloseOpenOutputResourceFormat(resource As BacnetFloatingOutputResource, isCloseOutput As Boolean, newFormat As Braretix.Network.Data.Formats.PortFormat)
+    Private Sub ChangeCloseOpenOutputResourceFormat(resource As BacnetFloatingOutputResource, isCloseOutput As Boolean, newFormat As PortFormat)
       ' Only the requested side is checked. An output value of -1 means that side has no hardware
       ' output, and nothing is changed.
       If resource Is Nothing OrElse (isCloseOutput AndAlso resource.CloseOutput.Value = -1) OrElse (Not isCloseOutput AndAlso resource.OpenOutput.Value = -1) Then

@@ -15,7 +15,7 @@ Namespace Shapes.Blocks.Bacnet
   <Serializable()>
   <SinglePlatformRequirement("Bacnet"), SinglePlatformRequirement("ComSensor"), ContextualHelp(911)>
   Public Class BacnetSmartVueCondition
-    Inherits Braretix.Gpl.Model.Blocks.CollapsibleBlock
+    Inherits CollapsibleBlock
     Implements ILimitedResource
 
 #Region "Public members"
@@ -46,7 +46,7 @@ Namespace Shapes.Blocks.Bacnet
     End Property
 
     <Browsable(False)>
-    Public Property Index As Integer
+    Public Property Index As Integer Implements ILimitedResource.Index
       Get
         Return CInt(IndexProperty.Value)
       End Get
@@ -139,7 +139,7 @@ Namespace Shapes.Blocks.Bacnet
       Return newInput
     End Function
 
-    Protected Overrides Sub OnPropertyChanged(prop As Braretix.Gpl.Model.Properties.ShapeProperty, oldValue As Object, newValue As Object)
+    Protected Overrides Sub OnPropertyChanged(prop As ShapeProperty, oldValue As Object, newValue As Object)
       MyBase.OnPropertyChanged(prop, oldValue, newValue)
 
       ' An empty or null condition leaves Name unchanged, so clearing the condition does not blank

@@ -15,7 +15,7 @@ Namespace Shapes.Blocks.Bacnet
   <Serializable()>
   <SinglePlatformRequirement("Bacnet"), SinglePlatformRequirement("ComSensor"), ContextualHelp(914)>
   Public Class BacnetSmartVueRegister
-    Inherits Braretix.Gpl.Model.Blocks.CollapsibleBlock
+    Inherits CollapsibleBlock
     Implements ILimitedResource
 
 #Region "Public members"
@@ -64,7 +64,7 @@ Namespace Shapes.Blocks.Bacnet
     End Property
 
     <Browsable(False)>
-    Public Property Index As Integer
+    Public Property Index As Integer Implements ILimitedResource.Index
       Get
         Return CInt(IndexProperty.Value)
       End Get
@@ -167,7 +167,7 @@ Namespace Shapes.Blocks.Bacnet
       Return valVue
     End Function
 
-    Protected Overrides Sub OnPropertyChanged(prop As Braretix.Gpl.Model.Properties.ShapeProperty, oldValue As Object, newValue As Object)
+    Protected Overrides Sub OnPropertyChanged(prop As ShapeProperty, oldValue As Object, newValue As Object)
       MyBase.OnPropertyChanged(prop, oldValue, newValue)
 
       ' Same rule as Condition: only a non-empty register name replaces Name.

@@ -5,7 +5,7 @@ Namespace Shapes.Blocks.Bacnet
   ''' module but no priority.
   ''' </summary>
   <Serializable()> _
-  <Braretix.Gpl.Model.ContextualHelp(909)> _
+  <ContextualHelp(909)> _
   Public Class GenericBacnetSmartVueCondition
     Inherits GenericMemoryElementBlock
 

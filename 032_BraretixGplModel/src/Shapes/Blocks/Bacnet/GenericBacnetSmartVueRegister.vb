@@ -5,7 +5,7 @@ Namespace Shapes.Blocks.Bacnet
   ''' ports.
   ''' </summary>
   <Serializable()> _
-  <Braretix.Gpl.Model.ContextualHelp(974)> _
+  <ContextualHelp(974)> _
   Public Class GenericBacnetSmartVueRegister
     Inherits GenericMemoryElementBlock
 

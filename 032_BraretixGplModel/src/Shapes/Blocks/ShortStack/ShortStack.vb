@@ -777,7 +777,7 @@ Namespace Shapes.Blocks.ShortStack
         ''' </summary>
         ''' <value></value>
         ''' <remarks></remarks>
-        Private Property IMeasurementConvertible_MeasurementSystem() As Braretix.Network.Data.MeasurementSystem Implements Braretix.Gpl.Model.IMeasurementConvertible.MeasurementSystem
+        Private Property IMeasurementConvertible_MeasurementSystem() As Braretix.Network.Data.MeasurementSystem Implements IMeasurementConvertible.MeasurementSystem
             Get
                 ' The getter reads the project, not a stored field, so a value passed to the
                 ' setter is not what comes back here. With no project it reports SI.
@@ -968,7 +968,7 @@ Namespace Shapes.Blocks.ShortStack
     <Serializable(), SinglePlatformRequirement("ShortStack"), ContextualHelp(803)> _
     Public Class ShortStackEnumConstant
         Inherits ShortStackConstantObject
-        Implements Braretix.Gpl.Model.IEnumeratedConstant
+        Implements IEnumeratedConstant
 
         ''' <summary>
         ''' Gets the programmatic name of the block

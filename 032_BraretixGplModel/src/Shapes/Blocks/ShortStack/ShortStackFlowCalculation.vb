@@ -12,7 +12,7 @@ Namespace Shapes.Blocks.ShortStack
     <SinglePlatformRequirement("ShortStack")>
     <ContextualHelp(1156)>
     Public Class ShortStackFlowCalculation
-        Inherits Base.CompositeBlock
+        Inherits CompositeBlock
 
 
         Public Overrides ReadOnly Property ProgrammaticName As String

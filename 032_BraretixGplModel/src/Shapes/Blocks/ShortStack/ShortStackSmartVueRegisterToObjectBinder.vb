@@ -53,7 +53,7 @@ Namespace Shapes.Blocks.ShortStack
             Return Nothing
         End Function
 
-        Public Overrides ReadOnly Property Category As Shapes.BlockCategory
+        Public Overrides ReadOnly Property Category As BlockCategory
             Get
                 Return BlockCategory.General
             End Get
