@@ -1,9 +1,6 @@
 Imports Braretix.Network.Data.Bacnet
 Imports Braretix.Network.Data.Bacnet.Asn
 
-' The ASN.1 codec of part 008 is still pending (it waits on part 028's network object classes),
-' so these tests compile only once BACNET_ASN is defined or this #If is removed.
-#If BACNET_ASN Then
 ''' <summary>ASN.1 encoding and decoding of BACnet values (AsnEncoder / AsnDecoder).</summary>
 Public Class AsnCodecTests
 
@@ -84,4 +81,3 @@ Public Class AsnCodecTests
     End Sub
 
 End Class
-#End If
