@@ -11,6 +11,9 @@ Namespace Lon.Lns
 		Inherits NetworkVariable
 		Implements ILnsEntity, ILnsMonitorable
 
+		' Fields the members below read and write.
+		Private m_Type As TypeFormatInfo
+
 		Private m_LnsNetworkVariable As LcaNetworkVariable
 		Private m_Format As TypeFormatInfo
 		Private m_ProgrammaticName As String
@@ -514,7 +517,7 @@ Namespace Lon.Lns
 						' Warnings are logged at warning severity and the type change goes on. Any
 						' other error goes to the outer handler, which logs it once.
 						If DirectCast(ObjectServer, LnsObjectServer).IsWarningMessage(ex) Then
-							ErrorManager.LogMessageBackgroundOnly(ex.Message, ex.Source, MessageSeverity.Warning)
+							ErrorManager.LogMessageBackgroundOnly(ex.Message, ex.Source, MessageSeverity.Important)
 						Else
 							' Throw exception
 							Throw

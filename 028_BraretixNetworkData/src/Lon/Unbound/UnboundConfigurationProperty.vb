@@ -8,6 +8,13 @@ Namespace Lon.Unbound
     Public Class UnboundConfigurationProperty
 
         Inherits ConfigurationProperty
+
+        ' Fields the members below read and write.
+        Private m_Elements As List(Of ConfigurationPropertyElement)
+        Private m_Flags As ConfigurationPropertyFlags
+        Private m_Name As String
+        Private m_TypeIndex As Integer
+        Private m_TypeScope As FileScope
 #Region "Fields"
 
 #Region " Format "
