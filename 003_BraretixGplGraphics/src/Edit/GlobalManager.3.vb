@@ -51,6 +51,7 @@ Partial Public Class GlobalManager
         m_MousePoints = New Formats.MousePoints(m_PointManager)
         m_ImageManager = New Images.ImageManager(Me)
         m_LinkManager = New LinkManager(Me, m_RegionManager)
+        m_AutoLinkManager = New Links.AutoLinkManager(Me)
         ' Each instance takes the next number from m_Count: the third manager created gets 3.
         m_Count += 1
         m_Index = m_Count

@@ -1,4 +1,5 @@
 Namespace Edit.Enums
+#If False Then ' a second MouseInShape: MouseInShape.vb is the one the callers' names and values fit
     ''' <summary>
     ''' Binary code can be used to combine Value. Used in shape to detect if mouse is inside its region or not.
     ''' </summary>
@@ -46,6 +47,7 @@ Namespace Edit.Enums
         ''' </summary>
         Mouvable = Displacing Or InSide Or CanMove
     End Enum
+#End If
     Public Enum HotKeys
         Cancel
         Delete
@@ -99,6 +101,7 @@ Namespace Edit.Enums
         Sizable = 8
     End Enum
 
+#If False Then ' a second Locations: Locations.vb is the one used
     ''' <summary>
     ''' If you want to add parameter value in Enum Value, you must use a power of 2 because of Flags usage
     ''' <para>then you can test if flag is set by using And Or ...</para>
@@ -113,6 +116,7 @@ Namespace Edit.Enums
         WorkSpace = 2
         GragPoint = 4
     End Enum
+#End If
 
     Public Enum ArrowStates
         MoveAllPoints

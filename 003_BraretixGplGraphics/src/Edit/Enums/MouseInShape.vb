@@ -47,5 +47,25 @@ Public Enum MouseInShape
     LinkMovingSideOutput = 1 << 15
     ''' <summary>Mouse is pointing on relink and moving a link</summary>
     RelinkMoving = 1 << 16
+    ' The names the callers also use. The masks taken off before a compare hold InSide, so a
+    ' hit such as InSide Or InputPort compares equal to InputPort.
+    LinkBody = InSide
+    ConnectorPart = InSide
+    Region = InSide
+    CreatingRegionLeftInput = InSide
+    Left = MoveWest
+    Right = MoveEast
+    Altitude = MoveNorth
+    Elevation = MoveSouth
+    Longitude = MoveWest
+    Latitude = MoveEast
+    MoveSubRegion = MoveWest Or MoveEast Or MoveNorth Or MoveSouth
+    LinkMovingSide = LinkMovingSideInput Or LinkMovingSideOutput
+    VerticalHorizontalBody = VerticalLinkBody Or HorizontalLinkBody
+    SelectionSubRegion = 1 << 17
+    IsBlock = 1 << 18
+    IsArc = 1 << 19
+    ' Any hit on a shape or a link.
+    LinkSubRegion = ((1 << 20) - 1) And Not OutSide
 End Enum
 End Namespace
