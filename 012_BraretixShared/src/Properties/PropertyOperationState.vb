@@ -25,6 +25,18 @@ Namespace Properties
     ''' </summary>
     ''' <remarks></remarks>
     Meaningless
+    ''' <summary>
+    ''' States the model's view models name when they switch a property off.
+    ''' </summary>
+    Active
+    All
+    Any
+    Edit
+    EditValue
+    Invisible
+    NonOperational
+    [ReadOnly]
+    View
   End Enum
 #End Region
 

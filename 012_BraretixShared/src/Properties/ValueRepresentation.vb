@@ -18,6 +18,25 @@ Namespace Properties
     ''' </summary>
     AsString
     AsHex
+    ''' <summary>
+    ''' Forms the model's view models ask for; the writers treat them as the default form.
+    ''' </summary>
+    Attribute
+    CustomEnum
+    DisplayAndModel
+    Engineering
+    [Enum]
+    EnumText
+    Enumeration
+    HexadecimalNumber
+    IntegerValue
+    Name
+    [String]
+    StringRepresentation
+    StringValue
+    Text
+    User
+    Value
   End Enum
 End Namespace
 #End Region

@@ -68,17 +68,17 @@ Namespace CodeLibrary
         ''' Cases are tried in order. The constructor clears the preference when preconfigured
         ''' resources are off, so ToNextResource requires both flags.
         ''' </summary>
-        Public ReadOnly Property AutoIncrementMode() As CodeLibrary.AutoIncrementMode
+        Public ReadOnly Property AutoIncrementMode() As Global.Braretix.Gpl.Model.CodeLibrary.AutoIncrementMode
             Get
                 Select Case True
                     Case Not AutoIncrementNumbers
-                        Return CodeLibrary.AutoIncrementMode.None
+                        Return Global.Braretix.Gpl.Model.CodeLibrary.AutoIncrementMode.None
                     Case m_UsePreconfiguredResources AndAlso Not m_PreferPreconfiguredResources
-                        Return CodeLibrary.AutoIncrementMode.ToNextSlot
+                        Return Global.Braretix.Gpl.Model.CodeLibrary.AutoIncrementMode.ToNextSlot
                     Case m_UsePreconfiguredResources AndAlso m_PreferPreconfiguredResources
-                        Return CodeLibrary.AutoIncrementMode.ToNextResource
+                        Return Global.Braretix.Gpl.Model.CodeLibrary.AutoIncrementMode.ToNextResource
                     Case Else
-                        Return CodeLibrary.AutoIncrementMode.ToNew
+                        Return Global.Braretix.Gpl.Model.CodeLibrary.AutoIncrementMode.ToNew
                 End Select
             End Get
         End Property
@@ -837,7 +837,7 @@ Namespace CodeLibrary
                 If Me.m_PropertyDuplicatesIndex.Item(limitedProp) < 0 Then
                     ' In a non-local project the original index is not treated as occupied.
                     Dim occupiedIndex As Integer = If(Me.m_IsLocalProject, Me.m_PropertyIndexesBeforeAdd.Item(limitedProp), -1)
-                    Dim incrementMode As CodeLibrary.AutoIncrementMode = If(blockNeedsToBeRedirected, CodeLibrary.AutoIncrementMode.ToNew, Me.AutoIncrementMode)
+                    Dim incrementMode As Global.Braretix.Gpl.Model.CodeLibrary.AutoIncrementMode = If(blockNeedsToBeRedirected, Global.Braretix.Gpl.Model.CodeLibrary.AutoIncrementMode.ToNew, Me.AutoIncrementMode)
                     resourceIndexToInsert = Me.CreateAutoIncrementHelper(snippetResource, project).AutoIncrement(incrementMode, limitedProp.ResourceType, occupiedIndex)
                 Else
                     If Not Me.m_PropertyIndexesAfterAdd.TryGetValue(Me.m_LimitedResourceProperties.Item(Me.m_PropertyDuplicatesIndex.Item(limitedProp)), resourceIndexToInsert) Then

@@ -26,7 +26,7 @@ Namespace CodeLibrary
 
         End Sub
 
-        Public Function GetResource(resourceType As Type, index As Integer) As ResourceUsageInfo
+        Public Function GetResource(resourceType As Type, index As Integer) As ResourceUsageInfo Implements IResourceContainer.GetResource
 
             For Each item In Me
                 ' The runtime type must equal resourceType exactly, so an item of a subclass is

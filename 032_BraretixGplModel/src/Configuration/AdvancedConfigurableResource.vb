@@ -25,6 +25,8 @@ Namespace Configuration
 		Implements IWritableAware
 		Implements IReadableAware
 		Implements IChangeableMeasurementSystem
+		Implements IWritableObject
+		Implements IReadableObject
 
 #Region " Fields  "
 
@@ -167,7 +169,7 @@ Namespace Configuration
 
 #Region " Cancel & Save "
 
-		Public Overrides Sub Cancel()
+		Public Overrides Sub Cancel() Implements IObjectPropertyContainer.Cancel
 			BeginUpdate()
 			Try
 				' ManageRelationsFirst decides whether related resources are handled before or
@@ -191,7 +193,7 @@ Namespace Configuration
 			Next
 		End Sub
 
-		Public Overrides Sub Save()
+		Public Overrides Sub Save() Implements IObjectPropertyContainer.Save
 			' While this resource or its project is deserializing, only property values are saved.
 			' Relations and the lock are skipped.
 			If Deserializing OrElse (Project IsNot Nothing AndAlso Project.InDeserializationProcess) Then
@@ -217,7 +219,7 @@ Namespace Configuration
 			Next
 		End Sub
 
-		Public Overridable Function HasChanged() As Boolean
+		Public Overridable Function HasChanged() As Boolean Implements IObjectPropertyContainer.HasChanged
 			For Each prop As ObjectProperty In Properties
 				' Returns at the first changed property.
 				If prop.HasChanged() Then Return True
@@ -655,9 +657,45 @@ Namespace Configuration
 
 #End Region
 
+#Region " Xml "
+
+		Public Function ToXml() As String Implements IObjectPropertyContainer.ToXml
+			Return ObjectXmlHelper.WriteToXml(Me)
+		End Function
+
+		Public Function ToXml(nameResolver As XmlTypeNameResolver) As String Implements IObjectPropertyContainer.ToXml
+			Return ObjectXmlHelper.WriteToXml(Me, nameResolver)
+		End Function
+
+		Public Function WriteToXmlNode(parentNode As Xml.XmlNode) As Xml.XmlNode Implements IObjectPropertyContainer.WriteToXmlNode
+			Return ObjectXmlHelper.WriteToXmlNode(Me, parentNode)
+		End Function
+
+		Public Function WriteToXmlNode(parentNode As Xml.XmlNode, createContainerNode As Boolean) As Xml.XmlNode Implements IObjectPropertyContainer.WriteToXmlNode
+			Return ObjectXmlHelper.WriteToXmlNode(Me, parentNode, createContainerNode)
+		End Function
+
+		Public Sub ReadFromXml(xmlText As String) Implements IObjectPropertyContainer.ReadFromXml
+			ObjectXmlHelper.ReadFromXml(Me, xmlText)
+		End Sub
+
+		Public Sub ReadFromXml(xmlText As String, nameResolver As XmlTypeNameResolver) Implements IObjectPropertyContainer.ReadFromXml
+			ObjectXmlHelper.ReadFromXml(Me, xmlText, nameResolver)
+		End Sub
+
+		Public Sub ReadFromXmlNode(parentNode As Xml.XmlNode) Implements IObjectPropertyContainer.ReadFromXmlNode
+			ObjectXmlHelper.ReadFromXmlNode(Me, parentNode)
+		End Sub
+
+		Public Sub ReadFromXmlNode(parentNode As Xml.XmlNode, inContainerNode As Boolean) Implements IObjectPropertyContainer.ReadFromXmlNode
+			ObjectXmlHelper.ReadFromXmlNode(Me, parentNode, inContainerNode)
+		End Sub
+
+#End Region
+
 #Region " Property validation "
 
-		Public Overridable Sub ValidateProperties()
+		Public Overridable Sub ValidateProperties() Implements IObjectPropertyContainer.ValidateProperties
 			For Each prop As ObjectProperty In Properties
 				If prop.IsReadOnly Then
 					Continue For

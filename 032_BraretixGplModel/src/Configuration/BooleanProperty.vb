@@ -84,7 +84,7 @@ Namespace Configuration
             Me.Save()
         End Sub
 
-        Public Overrides Sub Save(Optional ByVal force As Boolean = False)
+        Public Overrides Sub Save(ByVal force As Boolean)
             Me.m_OldValue = Me.m_Value
         End Sub
 

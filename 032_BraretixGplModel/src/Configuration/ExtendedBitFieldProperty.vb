@@ -194,7 +194,7 @@ Namespace Configuration
             End If
         End Sub
 
-        Public Overrides Sub Save(Optional ByVal force As Boolean = False)
+        Public Overrides Sub Save(ByVal force As Boolean)
             For Each bit In Me.Bits
                 ' force is not passed on to the fields.
                 bit.Save()

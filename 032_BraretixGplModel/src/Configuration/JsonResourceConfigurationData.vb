@@ -18,7 +18,7 @@ Namespace Configuration
         ''' <summary>
         ''' Gets or sets the rules for data.
         ''' </summary>
-        Public Property Data As System.String Implements IResourceConfigurationData.Data
+        Public Property Data As System.String
 
         ''' <summary>
         ''' Gets a value indicating whether this data is consider empty.

@@ -126,7 +126,7 @@ Namespace Configuration
         ''' Save, Cancel and HasChanged reach every element, including those excluded from the
         ''' binary stream.
         ''' </summary>
-        Public Overrides Sub Save(Optional ByVal force As Boolean = False)
+        Public Overrides Sub Save(ByVal force As Boolean)
             For Each p As ResourceProperty In Me.m_Elements
                 p.Save(force)
             Next

@@ -38,7 +38,7 @@ Namespace Configuration.Bacnet
         <NonSerialized()>
         Private m_IsTemporary As Boolean
 
-        Public Property IsTemporary As Boolean Implements ICalendarResource.IsTemporary
+        Public Property IsTemporary As Boolean
             Get
                 Return m_IsTemporary
             End Get
@@ -71,7 +71,7 @@ Namespace Configuration.Bacnet
             End Get
         End Property
 
-        Public ReadOnly Property XmlConfiguration() As StringProperty
+        Public ReadOnly Property XmlConfiguration() As StringProperty Implements ICalendarResource.XmlConfiguration
             Get
                 Return DirectCast(Me.Properties("XmlConfiguration"), StringProperty)
             End Get
@@ -282,7 +282,7 @@ Namespace Configuration.Bacnet
             End Get
         End Property
 
-        Public ReadOnly Property XmlConfiguration() As StringProperty
+        Public ReadOnly Property XmlConfiguration() As StringProperty Implements IScheduleResource.XmlConfiguration
             Get
                 Return DirectCast(Me.Properties("XmlConfiguration"), StringProperty)
             End Get
@@ -715,7 +715,7 @@ Namespace Configuration.Bacnet
             End Get
         End Property
 
-        Public ReadOnly Property DefaultValue As [Shared].Properties.ScalarProperty
+        Public ReadOnly Property DefaultValue As ScalarProperty
             Get
                 Return DirectCast(Me.Properties("DefaultValue"), ScalarProperty)
             End Get
@@ -732,13 +732,13 @@ Namespace Configuration.Bacnet
             End Get
         End Property
 
-        Public Overrides ReadOnly Property ObjectType() As [Shared].Properties.ScalarProperty
+        Public Overrides ReadOnly Property ObjectType() As ScalarProperty
             Get
                 Return Me.ActuatorSetpoint.ObjectType
             End Get
         End Property
 
-        Public Overrides ReadOnly Property Visible() As [Shared].Properties.BooleanProperty
+        Public Overrides ReadOnly Property Visible() As BooleanProperty
             Get
                 Return Me.ActuatorSetpoint.Visible
             End Get

@@ -335,13 +335,13 @@ Namespace Configuration.Bacnet
 
 #End Region
 
-        Public ReadOnly Property EnumerationProperty As ResourceProperty Implements IBacnetAlarmParametersProvider.EnumerationProperty
+        Public ReadOnly Property EnumerationProperty As ResourceProperty Implements IEnumerationResource.EnumerationProperty
             Get
                 Return EnumID
             End Get
         End Property
 
-        Public ReadOnly Property DefaultValueProperty As ResourceProperty Implements IBacnetAlarmParametersProvider.DefaultValueProperty
+        Public ReadOnly Property DefaultValueProperty As ResourceProperty Implements IEnumerationResource.DefaultValueProperty
             Get
                 Return [Default]
             End Get

@@ -99,7 +99,7 @@ Namespace Configuration.Bacnet
         ''' The getter returns Nothing without a project, with ObjectUnit at 255, or when the key is
         ''' unknown. The setter ignores Nothing, so clearing needs InvalidEnumID written directly.
         ''' </summary>
-        Public Property Enumeration As Enumeration
+        Public Property Enumeration As Enumeration Implements IEnumerationResource.Enumeration
             Get
                 Dim enumerationValue As Enumeration = Nothing
                 If Project IsNot Nothing AndAlso Me.ObjectUnit IsNot Nothing AndAlso Me.ObjectUnit.Value <> InvalidEnumID Then

@@ -33,13 +33,13 @@ Namespace Configuration.Bacnet
         ''' <summary>
         ''' Gets the alarm parameters
         ''' </summary>
-        Public ReadOnly Property AlarmParameters() As BacnetAlarmParametersProperty
+        Public ReadOnly Property AlarmParameters() As BacnetAlarmParametersProperty Implements IBacnetAlarmParametersProvider.AlarmParameters
             Get
                 Return DirectCast(GetElement("AlarmParameters"), BacnetAlarmParametersProperty)
             End Get
         End Property
 
-        Public ReadOnly Property AlarmEnable() As BooleanProperty
+        Public ReadOnly Property AlarmEnable() As BooleanProperty Implements IBacnetAlarmParametersProvider.AlarmEnable
             Get
                 ' Refreshed on every read, so a value written into the returned property is
                 ' overwritten the next time it is read.
@@ -63,7 +63,7 @@ Namespace Configuration.Bacnet
         ''' Gets the alarm type.
         ''' </summary>
         ''' <value>The alarm type.</value>
-        Public ReadOnly Property AlarmType() As BacnetAlarmType
+        Public ReadOnly Property AlarmType() As BacnetAlarmType Implements IBacnetAlarmParametersProvider.AlarmType
             Get
                 ' The numeric object type value is reused unchanged as the alarm type.
                 Return CType(Me.ObjectType.Value, BacnetAlarmType)

@@ -209,7 +209,7 @@ Namespace Configuration.Bacnet
             End Get
         End Property
 
-        Public ReadOnly Property AlarmParameters As BacnetAlarmParametersProperty
+        Public ReadOnly Property AlarmParameters As BacnetAlarmParametersProperty Implements IBacnetAlarmParametersProvider.AlarmParameters
             Get
                 Return CType(Properties("AlarmParameters"), BacnetAlarmParametersProperty)
             End Get
@@ -227,7 +227,7 @@ Namespace Configuration.Bacnet
             End Get
         End Property
 
-        Public ReadOnly Property AlarmEnable As BooleanProperty
+        Public ReadOnly Property AlarmEnable As BooleanProperty Implements IBacnetAlarmParametersProvider.AlarmEnable
             Get
                 Return CType(Properties("AlarmEnable"), BooleanProperty)
             End Get

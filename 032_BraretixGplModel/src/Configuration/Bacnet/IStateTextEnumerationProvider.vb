@@ -1,5 +1,6 @@
 Namespace Configuration.Bacnet
 Public Interface IStateTextEnumerationProvider
+    Inherits Common.IEnumerationResource
 
     ''' <summary>
     ''' The List is returned as is, so callers can change the bindings through it.

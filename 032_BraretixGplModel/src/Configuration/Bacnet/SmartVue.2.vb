@@ -406,7 +406,7 @@ Namespace Configuration.Bacnet
       Return CType(output, BacnetSmartVueCompilationOutput)
     End Function
 
-    Public Sub CompileRegisterBindings(ByVal output As SmartVueCompilationOutput) Implements ISmartVueSceneConfigurationResource.CompileRegisterBindings
+    Public Sub CompileRegisterBindings(ByVal output As SmartVueCompilationOutput)
       ' This iterates a copy, so changes to m_RegisterBindings during resolution do not break the
       ' enumeration.
       Dim registerBindings As New List(Of SmartVueBindingInfo)(m_RegisterBindings)
@@ -452,8 +452,7 @@ Namespace Configuration.Bacnet
       Return CType(Me.GeneralOptions.Bits(2).Value, SmartVueTimeFormat)
     End Function
 
-    Public Function IsGlobalDateTimePropertyObsolete(ByVal memberValue As Integer, ByRef workaroundValues As String) As Boolean _
-      Implements ISmartVueSceneConfigurationResource.IsGlobalDateTimePropertyObsolete
+    Public Function IsGlobalDateTimePropertyObsolete(ByVal memberValue As Integer, ByRef workaroundValues As String) As Boolean
       ' This returns False for values that do not name an enum member. workaroundValues is set
       ' only when a replacement attribute exists, so an obsolete value without one returns True
       ' and leaves it unchanged.

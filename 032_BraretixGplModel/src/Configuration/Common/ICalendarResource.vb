@@ -4,7 +4,7 @@ Namespace Configuration.Common
     ''' for schedules.
     ''' </summary>
     Public Interface ICalendarResource
-        ReadOnly Property BinaryConfiguration As BinaryProperty
+        Inherits IResourceUser
         ReadOnly Property XmlConfiguration As StringProperty
 
         ''' <summary>

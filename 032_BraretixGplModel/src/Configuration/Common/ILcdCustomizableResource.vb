@@ -2,9 +2,9 @@ Namespace Configuration.Common
     Public Interface ILcdCustomizableResource
 
         ''' <summary>
-        ''' ConfigHolder is read-only; assign a holder only through SetConfigHolder.
+        ''' Starts a change session on the customizable configuration.
         ''' </summary>
-        ReadOnly Property ConfigHolder As LcdScreenCustomizableConfigHolder
+        Sub InitChanges()
 
         ''''<summary>
         ''' Create new instance of LcdScreenCustomizableConfigHolder

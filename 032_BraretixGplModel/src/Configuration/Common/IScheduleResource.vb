@@ -5,12 +5,12 @@ Namespace Configuration.Common
     ''' Represents common properties and methods between schedules and calendars
     ''' </summary>
     Public Interface IScheduleResource
+        Inherits IResourceUser
 
         ''' <summary>
         ''' Configuration is kept both as binary and as XML; ICalendarResource exposes the same pair
         ''' for calendars.
         ''' </summary>
-        ReadOnly Property BinaryConfiguration As BinaryProperty
 
         ReadOnly Property XmlConfiguration As StringProperty
 

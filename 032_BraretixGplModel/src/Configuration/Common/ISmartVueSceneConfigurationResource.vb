@@ -33,7 +33,5 @@ Namespace Configuration.Common
         Function GetTimeFormat() As SmartVueTimeFormat
 
         Function GetModuleResourceType() As Type
-
-        Sub ResetConfiguration()
     End Interface
 End Namespace

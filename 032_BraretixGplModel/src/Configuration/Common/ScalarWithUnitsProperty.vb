@@ -156,7 +156,7 @@ Namespace Configuration.Common
         ''' Clears the display unit so values show in base units again, and raises a change event
         ''' from the previous displayed value.
         ''' </summary>
-        Public Overridable Sub ResetUnits()
+        Public Overridable Sub ResetUnits() Implements Braretix.Network.Data.IPropertyWithUnits.ResetUnits
             Dim oldvalue As Double = CType(GetValue(), Double)
             m_CurrentUnits = Nothing
             OnValueChanged(New PropertyValueChangedEventArgs(Me, oldvalue, GetValue()))

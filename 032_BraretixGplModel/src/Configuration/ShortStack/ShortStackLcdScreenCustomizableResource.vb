@@ -343,7 +343,7 @@ Namespace Configuration.ShortStack
             Return ConfigHolder.IsDifferent(m_ConfigurationHolderBackup) OrElse MyBase.HasChanged()
         End Function
 
-        Public Sub InitChanges()
+        Public Sub InitChanges() Implements ILcdCustomizableResource.InitChanges
             If m_ConfigurationHolder IsNot Nothing Then
                 m_ConfigurationHolderBackup = m_ConfigurationHolder.Clone()
             End If

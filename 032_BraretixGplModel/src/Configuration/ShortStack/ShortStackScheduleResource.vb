@@ -140,7 +140,7 @@ Namespace Configuration.ShortStack
             End Set
         End Property
 
-        Public ReadOnly Property XmlConfiguration As StringProperty
+        Public ReadOnly Property XmlConfiguration As StringProperty Implements IScheduleResource.XmlConfiguration
             Get
                 Return Properties.Item("XmlConfiguration")
             End Get

@@ -121,7 +121,7 @@ Namespace Configuration.ShortStack
 
 #Region "Properties"
 
-        Public ReadOnly Property SceneManager As SmartVueSceneManager Implements ISmartVueSceneConfigurationResource.SceneManager
+        Public ReadOnly Property SceneManager As SmartVueSceneManager
             Get
                 Return Me.m_SceneManager
             End Get

@@ -314,7 +314,7 @@ Namespace Configuration.Common.Variables
       End SyncLock
 
     End Sub
-    Public Function HasSubscribers(prop As ObjectProperty)
+    Public Function HasSubscribers(prop As ObjectProperty) Implements IPropertySubscriptionManager.HasSubscribers
 
       SyncLock m_SubscribedValues
         Dim updatable As PowerList(Of ISubscriber) = Nothing
@@ -323,7 +323,7 @@ Namespace Configuration.Common.Variables
       End SyncLock
 
     End Function
-    Public Function IsSubscribed(prop As ObjectProperty, subscriber As ISubscriber)
+    Public Function IsSubscribed(prop As ObjectProperty, subscriber As ISubscriber) Implements IPropertySubscriptionManager.IsSubscribed
 
       SyncLock m_SubscribedValues
         Dim updatable As PowerList(Of ISubscriber) = Nothing

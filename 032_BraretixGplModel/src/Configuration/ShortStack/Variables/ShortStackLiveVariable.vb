@@ -36,7 +36,7 @@ Namespace Configuration.ShortStack.Variables
         ''' <summary>
         ''' Get the list of subscribers. N.B.: Subscribers can change anytime, even when the resources are reloading..
         ''' </summary>
-        Public ReadOnly Property Subscribers As PowerList(Of ISubscriber)
+        Public ReadOnly Property Subscribers As PowerList(Of ISubscriber) Implements ILiveVariable.Subscribers
             Get
                 Return m_Subscribers
             End Get
