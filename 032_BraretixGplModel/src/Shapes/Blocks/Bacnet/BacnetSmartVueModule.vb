@@ -573,6 +573,16 @@ Namespace Shapes.Blocks.Bacnet
         End Function
 
         ''' <summary>
+        ''' All ports are created once in CreatePorts; UpdateContent only shows or hides them.
+        ''' </summary>
+        <Browsable(False)>
+        Public ReadOnly Property UseDynamicPortCreation() As Boolean Implements IDynamicIOBlock.UseDynamicPortCreation
+            Get
+                Return False
+            End Get
+        End Property
+
+        ''' <summary>
         ''' Intentionally empty: detaching leaves the ports in whatever state the last UpdateContent
         ''' set.
         ''' </summary>

@@ -272,6 +272,15 @@ Namespace Shapes.Blocks.Bacnet
 
         End Sub
 
+        ''' <summary>
+        ''' The ports are created once in CreatePorts; the resource only shows or hides them.
+        ''' </summary>
+        Private ReadOnly Property UseDynamicPortCreation() As Boolean Implements IDynamicIOBlock.UseDynamicPortCreation
+            Get
+                Return False
+            End Get
+        End Property
+
         Private Sub IResourceDrivenContent_UpdateContent(resource As ConfigurableResource) Implements IResourceDrivenContent.UpdateContent
             ' A resource that is Nothing reaches UpdatePortsVisibility and changes nothing; a
             ' resource of another type makes CType throw.
