@@ -109,7 +109,7 @@ Namespace Shapes.Blocks.Bacnet
         ''' Indicates if we use dynamic port creation
         ''' </summary>
         <Browsable(False)>
-        Public ReadOnly Property UseDynamicPortCreation As Boolean
+        Public ReadOnly Property UseDynamicPortCreation As Boolean Implements IDynamicIOBlock.UseDynamicPortCreation
             Get
                 ' Always False. The full port set is built once in CreatePorts, and later changes
                 ' only alter visibility and program-only state, never the set of ports.
@@ -571,16 +571,6 @@ Namespace Shapes.Blocks.Bacnet
             Me.CopyShapeProperties(newClone)
             Return newClone
         End Function
-
-        ''' <summary>
-        ''' All ports are created once in CreatePorts; UpdateContent only shows or hides them.
-        ''' </summary>
-        <Browsable(False)>
-        Public ReadOnly Property UseDynamicPortCreation() As Boolean Implements IDynamicIOBlock.UseDynamicPortCreation
-            Get
-                Return False
-            End Get
-        End Property
 
         ''' <summary>
         ''' Intentionally empty: detaching leaves the ports in whatever state the last UpdateContent

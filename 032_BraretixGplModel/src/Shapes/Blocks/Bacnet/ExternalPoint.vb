@@ -164,7 +164,7 @@ Namespace Shapes.Blocks.Bacnet
         End Property
 
         <Browsable(False)>
-        Public ReadOnly Property UseDynamicPortCreation As Boolean
+        Public ReadOnly Property UseDynamicPortCreation As Boolean Implements IDynamicIOBlock.UseDynamicPortCreation
             Get
                 Return False
             End Get
@@ -271,15 +271,6 @@ Namespace Shapes.Blocks.Bacnet
         Private Sub IResourceDrivenContent_DeattachFromResource(resource As ConfigurableResource) Implements IResourceDrivenContent.DeattachFromResource
 
         End Sub
-
-        ''' <summary>
-        ''' The ports are created once in CreatePorts; the resource only shows or hides them.
-        ''' </summary>
-        Private ReadOnly Property UseDynamicPortCreation() As Boolean Implements IDynamicIOBlock.UseDynamicPortCreation
-            Get
-                Return False
-            End Get
-        End Property
 
         Private Sub IResourceDrivenContent_UpdateContent(resource As ConfigurableResource) Implements IResourceDrivenContent.UpdateContent
             ' A resource that is Nothing reaches UpdatePortsVisibility and changes nothing; a
