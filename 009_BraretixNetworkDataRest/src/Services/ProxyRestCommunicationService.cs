@@ -63,6 +63,11 @@ namespace Braretix.Network.Data.Rest.Services
         }
 
         /// <summary>
+        /// A REST connection is always enabled for communication; whether it is open is told by IsOpen.
+        /// </summary>
+        public bool IsEnabledForCommunication => true;
+
+        /// <summary>
         /// Gets a text supposed to display the type of connection and target that is managed by this service, for display purposes.
         /// </summary>
         public string ConnectionDisplayName

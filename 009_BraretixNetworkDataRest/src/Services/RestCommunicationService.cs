@@ -25,10 +25,10 @@ namespace Braretix.Network.Data.Rest.Services
 		static RestCommunicationService()
 		{
 			ServiceManager.RegisterService("RestCommunication", typeof(RestCommunicationService));
-			ServiceManager.RegisterService("RestFile", typeof(RestFileService));
-			ServiceManager.RegisterService("RestBacnet", typeof(RestBacnetService));
-			ServiceManager.RegisterService("RestDeviceInformation", typeof(RestDeviceInformationService));
-			ServiceManager.RegisterService("RestDatabaseExploration", typeof(RestDatabaseExplorationService));
+			ServiceManager.RegisterService("RestFile", typeof(V1.IP.RestFileService));
+			ServiceManager.RegisterService("RestBacnet", typeof(V1.Bacnet.RestBacnetService));
+			ServiceManager.RegisterService("RestDeviceInformation", typeof(V1.IP.RestDeviceInformationService));
+			ServiceManager.RegisterService("RestDatabaseExploration", typeof(V1.IP.RestDatabaseExplorationService));
 
 			System.Net.ServicePointManager.ServerCertificateValidationCallback += new System.Net.Security.RemoteCertificateValidationCallback((sender, cert, chain, sslPolicyErrors) => true);
 		}
@@ -418,28 +418,8 @@ namespace Braretix.Network.Data.Rest.Services
 		/// </summary>
 		private void CreateServices(IRestResponse response)
 		{
-			try
-			{
-				var xmlDoc = new XmlDocument();
-				xmlDoc.XmlResolver = null;
-				xmlDoc.LoadXml(response.Content);
-				var services = xmlDoc.SelectSingleNode("descendant::SupportedServices");
-
-				m_Owner.AddService(new RestDeviceInformationService(m_Owner));
-
-				if (services.SelectSingleNode("SupportedService[Name/text()='NetworkTrees'] | NetworkTrees") != null)
-					m_Owner.AddService(new RestDatabaseExplorationService(m_Owner));
-
-				if (services.SelectSingleNode("SupportedService[Name/text()='FileRepository'] | FileRepository") != null)
-					m_Owner.AddService(new RestFileService(m_Owner));
-
-				if (services.SelectSingleNode("SupportedService[Name/text()='BacnetDevice'] | BacnetDevice") != null)
-					m_Owner.AddService(new RestBacnetService(m_Owner));
-			}
-			catch (Exception e)
-			{
-				throw new ApplicationException("Cannot retrieve the list of supported services.", e);
-			}
+			// The services of the API version the device answers with, through the creator of that version.
+			RestServiceCreatorFactory.GetCreator((RemoteApiVersions ?? RestApiVersionHelper.DefaultApiVersions).Max()).CreateServices(this, m_Owner);
 		}
 
 		private List<string> GetSupportedServices()
@@ -485,6 +465,11 @@ namespace Braretix.Network.Data.Rest.Services
 		{
 			get { return m_Open; }
 		}
+
+		/// <summary>
+		/// A REST connection is always enabled for communication; whether it is open is told by IsOpen.
+		/// </summary>
+		public bool IsEnabledForCommunication => true;
 
 		/// <summary>
 		/// Gets the path put before the requests' paths: none, they are relative to the device's address.

@@ -8,6 +8,7 @@ using Braretix.Network.Data.Rest.Requests.V1.Bacnet;
 using Braretix.Network.Data.Services;
 using Braretix.Shared.Tools;
 using System;
+using DateTime = System.DateTime;
 using System.Collections.Generic;
 using System.Linq;
 using System.Net;

@@ -1,4 +1,5 @@
 using System;
+using System.Collections.Generic;
 using System.Xml;
 
 using RestSharp;
@@ -13,11 +14,11 @@ namespace Braretix.Network.Data.Rest.Services.V1.IP
 	/// </summary>
 	public class RestDatabaseExplorationService : RestService, IDatabaseExplorationService
 	{
-		public GenericNetworkObjectCollection<INetwork> Networks
+		public List<INetwork> Networks
 		{
 			get { return m_Networks; }
 		}
-		private GenericNetworkObjectCollection<INetwork> m_Networks = new GenericNetworkObjectCollection<INetwork>();
+		private List<INetwork> m_Networks = new List<INetwork>();
 
 		public RestDatabaseExplorationService(INetworkObject owner)
 			: base(owner)

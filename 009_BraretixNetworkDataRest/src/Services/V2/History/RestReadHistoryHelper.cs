@@ -2,7 +2,6 @@ using System;
 
 using Newtonsoft.Json.Linq;
 
-using Braretix.Network.Data.Rest.Helpers;
 using Braretix.Shared.Json;
 
 namespace Braretix.Network.Data.Rest.Services.V2.History
