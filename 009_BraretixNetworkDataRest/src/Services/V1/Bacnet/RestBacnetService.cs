@@ -4,7 +4,6 @@ using Braretix.Network.Data.Bacnet.Asn;
 using Braretix.Network.Data.Bacnet.Services;
 using Braretix.Network.Data.Rest.Requests;
 using Braretix.Network.Data.Rest.Services.Common.Bacnet;
-using Braretix.Network.Data.Rest.Requests.V1.Bacnet;
 using Braretix.Network.Data.Services;
 using Braretix.Shared.Tools;
 using System;
@@ -15,6 +14,7 @@ using System.Net;
 
 namespace Braretix.Network.Data.Rest.Services.V1.Bacnet
 {
+   using Braretix.Network.Data.Rest.Requests.V1.Bacnet;
    /// <summary>
    /// Implementation of <see cref="IBacnetService" /> to connect to device through a XML web Service.
    /// </summary>

@@ -1,5 +1,4 @@
 using Braretix.Network.Data.Rest.Requests;
-using Braretix.Network.Data.Rest.Requests.V1;
 using Braretix.Network.Data.Services;
 using Braretix.Shared.Xml;
 using System;
@@ -12,6 +11,7 @@ using System.Globalization;
 
 namespace Braretix.Network.Data.Rest.Services.V1.IP
 {
+    using Braretix.Network.Data.Rest.Requests.V1;
     /// <summary>
     /// Provides support for retrieving device information over a REST channel.
     /// </summary>

@@ -2,7 +2,6 @@ using System;
 using System.Collections.Generic;
 using System.Net;
 using Braretix.Network.Data.Rest.Requests;
-using Braretix.Network.Data.Rest.Requests.V1;
 using System.Xml;
 using Braretix.Network.Data.Services;
 using Braretix.Shared.Xml;
@@ -11,6 +10,7 @@ using RestSharp;
 
 namespace Braretix.Network.Data.Rest.Services.V1.IP
 {
+	using Braretix.Network.Data.Rest.Requests.V1;
     /// <summary>
 	/// Class to retrieve the device's information using its REST interface.
 	/// </summary>

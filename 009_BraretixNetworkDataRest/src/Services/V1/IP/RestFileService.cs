@@ -1,7 +1,6 @@
 using System;
 using System.Collections.Generic;
 using System.IO;
-using Braretix.Network.Data.Rest.Requests.V1;
 using System.Net;
 using Braretix.Network.Data.Rest.Requests;
 using System.Xml;
@@ -11,6 +10,7 @@ using RestSharp;
 
 namespace Braretix.Network.Data.Rest.Services.V1.IP
 {
+	using Braretix.Network.Data.Rest.Requests.V1;
 	/// <summary>
 	/// Class to provide file access through the REST interface.
 	/// </summary>
@@ -164,7 +164,7 @@ namespace Braretix.Network.Data.Rest.Services.V1.IP
 			var doc = new XmlDocument();
 			// Builds one <Files> document with a <Path> child for each entry, so all the deletions
 			// go in a single request. An empty sequence sends an empty <Files> element.
-			var filesNode = doc.WriteElementValueFromPath("Files", string.Empty);
+			var filesNode = XmlTools.WriteElementValueFromPath(doc, "Files", string.Empty);
 
 			foreach (var path in paths)
 			{

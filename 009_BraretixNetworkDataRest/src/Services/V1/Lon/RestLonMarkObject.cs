@@ -17,13 +17,13 @@ namespace Braretix.Network.Data.Rest.Services.V1.Lon
         private GenericNetworkObjectCollection<INetworkVariable> m_NetworkVariables;
         private GenericNetworkObjectCollection<IConfigurationProperty> m_ConfigurationProperties;
 
-        public ILonService LonService => GetOwnerOfType<IDevice>().GetService<ILonService>();
+        public RestLonService LonService => GetOwnerOfType<IDevice>().GetService<RestLonService>();
 
         public string ProgrammaticName => m_ProgrammaticName;
 
         public int TypeIndex => m_TypeIndex;
 
-        public int Index => Owner.GetService<ILonService>().LonMarkObjects.IndexOf(this); 
+        public int Index => LonService.LonMarkObjects.IndexOf(this); 
 
         /// <summary>
         /// The status is fetched from the device on first read and then cached until RefreshStatus

@@ -6,7 +6,6 @@ using Braretix.Network.Data.Bacnet;
 using Braretix.Network.Data.Bacnet.Services;
 using Braretix.Network.Data.Rest.Requests;
 using Braretix.Network.Data.Services;
-using Braretix.Network.Data.Services.Architecture;
 using Newtonsoft.Json.Linq;
 using RestSharp;
 
@@ -399,6 +398,22 @@ namespace Braretix.Network.Data.Rest.Services.V2.Bacnet
                 Tuple.Create(ppref, priority, value)
             });
         }
+        #endregion
+
+        #region Services the v2 REST API does not offer
+        // The v2 API has no route for private transfers, file objects, program changes or
+        // reinitialization: these throw NotSupportedException.
+        public byte[] SendPrivateData(int serviceNumber, byte[] data) { throw new NotSupportedException("Private transfers are not offered by the REST API v2."); }
+
+        public byte[] SendPrivateData(int serviceNumber, byte[] data, int retryCount, int retryTimer) { return SendPrivateData(serviceNumber, data); }
+
+        public byte[] ReadDeviceFile(int fileInstanceId, int startPosition, int count, bool streamAccess) { throw new NotSupportedException("File objects are not offered by the REST API v2."); }
+
+        public void WriteDeviceFile(int fileInstanceId, int startPosition, bool streamAccess, byte[] data) { throw new NotSupportedException("File objects are not offered by the REST API v2."); }
+
+        public void SendProgramChangeRequest(int programInstanceId, ProgramRequest request, int pollInterval, int timeOut) { throw new NotSupportedException("Program changes are not offered by the REST API v2."); }
+
+        public void Reinitialize(ReinitializationState state, string password) { throw new NotSupportedException("Reinitialization is not offered by the REST API v2."); }
         #endregion
     }
 }

@@ -81,8 +81,8 @@ namespace Braretix.Network.Data.Rest.Services.V2.Bacnet
         private string GetPropertyReferencesJson(IEnumerable<Tuple<ObjectPropertyReference, int, object>> properties)
         {
             var root = new JObject();
-            root.WriteElementValueFromPath("encode", "asn");
-            var prop = (JProperty)root.CreatePropertyFromPath("property-references");
+            JsonTools.WriteElementValueFromPath(root, "encode", "asn");
+            var prop = (JProperty)JsonTools.CreatePropertyFromPath(root, "property-references");
 
             var propertyReferences = new JArray();
             foreach (var property in properties)
