@@ -30,7 +30,8 @@ Public Class RestRequestTests
         Dim port = DirectCast(probe.LocalEndpoint, IPEndPoint).Port
         probe.Stop()
         m_BaseUrl = "http://127.0.0.1:" & port & "/api/rest/"
-        m_Listener.Prefixes.Add(m_BaseUrl)
+        m_Listener.Prefixes.Add("http://127.0.0.1:" & port & "/")
+        m_Listener.Prefixes.Add("http://localhost:" & port & "/")
         m_Listener.Start()
         Dim t As New Thread(AddressOf Serve) With {.IsBackground = True}
         t.Start()
@@ -140,5 +141,46 @@ Public Class RestRequestTests
 
         Assert.Equal(42, response.Data)
         Assert.Equal("GET", m_Seen.Single().Method)
+    End Sub
+
+    <Fact>
+    Public Sub ChallengeAnsweredUnauthorizedSignsInWithBasicThenTheCookieCarriesTheRequest()
+        m_Answer = Sub(q, r)
+                       If q.Cookies("session") IsNot Nothing Then
+                           r.StatusCode = 200
+                       ElseIf q.Url.AbsolutePath = "/auth/signin" AndAlso q.Headers("Authorization") = "Basic dTpw" Then
+                           r.AppendCookie(New Cookie("session", "s1", "/"))
+                           r.StatusCode = 200
+                       Else
+                           r.StatusCode = 401
+                       End If
+                   End Sub
+        Dim client = NewClient()
+        client.Authenticator = New HttpBasicWithChallengeAndCookieAuthenticator("Basic dTpw")
+
+        Assert.Equal(HttpStatusCode.OK, client.Execute(RestRequestFactory.CreateRequest(New InformationRequest())).StatusCode)
+
+        Assert.Equal({"/api/rest/challenge", "/auth/signin", "/auth/signin", "/api/rest/info"}, m_Seen.Select(Function(x) x.Path))
+        Assert.Equal({Nothing, Nothing, "Basic dTpw", Nothing}, m_Seen.Select(Function(x) x.Headers("Authorization")))
+    End Sub
+
+    <Fact>
+    Public Sub ChallengeRedirectedToAnotherHostOverHttpNeverGetsTheCredentials()
+        m_Answer = Sub(q, r)
+                       If q.Url.AbsolutePath = "/api/rest/challenge" Then
+                           r.Redirect(m_BaseUrl.Replace("127.0.0.1", "localhost") & "login")
+                       ElseIf q.Url.AbsolutePath = "/api/rest/login" Then
+                           r.StatusCode = 401
+                       Else
+                           r.StatusCode = 200
+                       End If
+                   End Sub
+        Dim client = NewClient()
+        client.Authenticator = New HttpBasicWithChallengeAndCookieAuthenticator("Basic dTpw")
+
+        client.Execute(RestRequestFactory.CreateRequest(New InformationRequest()))
+
+        Assert.Equal({"/api/rest/challenge", "/api/rest/login", "/api/rest/info"}, m_Seen.Select(Function(x) x.Path))
+        Assert.All(m_Seen, Sub(x) Assert.Null(x.Headers("Authorization")))
     End Sub
 End Class
