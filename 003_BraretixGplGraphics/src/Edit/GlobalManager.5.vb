@@ -16,6 +16,7 @@ Imports Braretix.Gpl.Model.Shapes
 Imports Braretix.Gpl.Model.Shapes.Blocks
 Imports Braretix.Shared.Collections
 Imports Enums = Braretix.Gpl.Graphics.Edit.Enums
+Imports MouseEventArgs = System.Windows.Forms.MouseEventArgs
 
 Namespace Edit
 Partial Public Class GlobalManager
