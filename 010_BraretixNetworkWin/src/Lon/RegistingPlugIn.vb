@@ -351,9 +351,9 @@ Public Class RegistingPlugIn
             PointCount = 0
             Text = CStr(GetProcessDescription(CancelProcess.Quering))
             ' Repaints the title before the query event is raised, and again after it.
-            Application.DoEvents()
+            System.Windows.Forms.Application.DoEvents()
             PlugIn.OnQueryProcessingEvent(Me, New QueryProcessingEventArgs(Me, True))
-            Application.DoEvents()
+            System.Windows.Forms.Application.DoEvents()
         End If
     End Sub
 
@@ -548,7 +548,7 @@ Public Class RegistingPlugIn
         End Select
 
         ' Lets the form repaint and take Cancel clicks between progress events.
-        Application.DoEvents()
+        System.Windows.Forms.Application.DoEvents()
     End Sub
 
     Private Sub StartSession(ByVal e As ProcessingEventArgs)
@@ -595,13 +595,13 @@ Public Class RegistingPlugIn
         LabelDatabasePercent.Text = GetPercentString(1)
         LabelDevicePercent.Text = GetPercentString(1)
 
-        Application.DoEvents()
+        System.Windows.Forms.Application.DoEvents()
         Update()
-        Application.DoEvents()
+        System.Windows.Forms.Application.DoEvents()
 
         ' Keeps the full bars visible briefly before PostExecute closes the form.
         System.Threading.Thread.Sleep(300)
-        Application.DoEvents()
+        System.Windows.Forms.Application.DoEvents()
     End Sub
 
     Private Function GetPercentString(ByVal value As Double) As String
