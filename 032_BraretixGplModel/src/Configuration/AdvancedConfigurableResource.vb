@@ -667,11 +667,11 @@ Namespace Configuration
 			Return ObjectXmlHelper.WriteToXml(Me, nameResolver)
 		End Function
 
-		Public Function WriteToXmlNode(parentNode As Xml.XmlNode) As Xml.XmlNode Implements IObjectPropertyContainer.WriteToXmlNode
+		Public Function WriteToXmlNode(parentNode As System.Xml.XmlNode) As System.Xml.XmlNode Implements IObjectPropertyContainer.WriteToXmlNode
 			Return ObjectXmlHelper.WriteToXmlNode(Me, parentNode)
 		End Function
 
-		Public Function WriteToXmlNode(parentNode As Xml.XmlNode, createContainerNode As Boolean) As Xml.XmlNode Implements IObjectPropertyContainer.WriteToXmlNode
+		Public Function WriteToXmlNode(parentNode As System.Xml.XmlNode, createContainerNode As Boolean) As System.Xml.XmlNode Implements IObjectPropertyContainer.WriteToXmlNode
 			Return ObjectXmlHelper.WriteToXmlNode(Me, parentNode, createContainerNode)
 		End Function
 
@@ -683,11 +683,11 @@ Namespace Configuration
 			ObjectXmlHelper.ReadFromXml(Me, xmlText, nameResolver)
 		End Sub
 
-		Public Sub ReadFromXmlNode(parentNode As Xml.XmlNode) Implements IObjectPropertyContainer.ReadFromXmlNode
+		Public Sub ReadFromXmlNode(parentNode As System.Xml.XmlNode) Implements IObjectPropertyContainer.ReadFromXmlNode
 			ObjectXmlHelper.ReadFromXmlNode(Me, parentNode)
 		End Sub
 
-		Public Sub ReadFromXmlNode(parentNode As Xml.XmlNode, inContainerNode As Boolean) Implements IObjectPropertyContainer.ReadFromXmlNode
+		Public Sub ReadFromXmlNode(parentNode As System.Xml.XmlNode, inContainerNode As Boolean) Implements IObjectPropertyContainer.ReadFromXmlNode
 			ObjectXmlHelper.ReadFromXmlNode(Me, parentNode, inContainerNode)
 		End Sub
 

@@ -104,7 +104,7 @@ Namespace Configuration
         ''' 4 and 1, the third property starts at 6. If prop is not in the stream, the result is the
         ''' full size.
         ''' </summary>
-        Public Function GetPropertyMemoryOffset(prop As ResourceProperty) As Integer
+        Public Function GetPropertyMemoryOffset(prop As ResourceProperty) As Integer Implements IResourcePropertyContainer.GetPropertyMemoryOffset
 
             Dim result As Integer = 0
             For Each p As ResourceProperty In Me.Properties

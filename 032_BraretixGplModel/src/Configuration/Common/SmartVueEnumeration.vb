@@ -37,7 +37,7 @@ Namespace Configuration.Common
         ''' shifts when an earlier enumeration is removed, and enum registers save and reload their
         ''' link by this number.
         ''' </summary>
-        Public ReadOnly Property Index As Integer
+        Public Overridable ReadOnly Property Index As Integer
             Get
                 If Me.m_SceneManager Is Nothing Then Return -1
                 Return Me.m_SceneManager.Enumerations.IndexOf(Me)
@@ -120,6 +120,13 @@ Namespace Configuration.Common
                 End Try
             Next
         End Sub
+
+        ''' <summary>
+        ''' The members as they are compiled into the string table; a system enumeration prefixes its separators.
+        ''' </summary>
+        Public Overridable Function GetCompiledMembers(format As SmartVueStringFormat) As List(Of String)
+            Return New List(Of String)(Me.Members)
+        End Function
 
         Public Overrides Function ToString() As String
             Return Me.m_Name.Value

@@ -610,7 +610,7 @@ Namespace Configuration.Variables
         ''' Requires the variable to be attached to a project. Otherwise there is no QueryManager
         ''' and this throws InvalidOperationException.
         ''' </summary>
-        Public Function BuildQuery(options As QueryBuildingOptions) As String
+        Public Function BuildQuery(options As QueryBuildingOptions) As String Implements Braretix.Shared.Queries.IQueryableTarget.BuildQuery
 
             If Me.QueryManager Is Nothing Then
                 Throw New InvalidOperationException("Missing query manager.")
