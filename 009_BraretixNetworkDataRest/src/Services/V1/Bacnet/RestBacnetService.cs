@@ -4,16 +4,17 @@ using Braretix.Network.Data.Bacnet.Asn;
 using Braretix.Network.Data.Bacnet.Services;
 using Braretix.Network.Data.Rest.Requests;
 using Braretix.Network.Data.Rest.Services.Common.Bacnet;
-using Braretix.Network.Data.Rest.Requests.V1.Bacnet;
 using Braretix.Network.Data.Services;
 using Braretix.Shared.Tools;
 using System;
+using DateTime = System.DateTime;
 using System.Collections.Generic;
 using System.Linq;
 using System.Net;
 
 namespace Braretix.Network.Data.Rest.Services.V1.Bacnet
 {
+   using Braretix.Network.Data.Rest.Requests.V1.Bacnet;
    /// <summary>
    /// Implementation of <see cref="IBacnetService" /> to connect to device through a XML web Service.
    /// </summary>
