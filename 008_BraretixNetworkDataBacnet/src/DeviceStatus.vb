@@ -10,4 +10,12 @@ Public Enum DeviceStatus
     DownloadInProgress = 3
     NonOperational = 4
     BackupInProgress = 5
+    ' Names the other callers use for the same states: not yet read, and no answer.
+    Unknown = Undefined
+    NotSet = Undefined
+    Unreachable = NotOnline
+    Disconnected = NotOnline
+    RequestFailed = NotOnline
+    RequestTimedOut = NotOnline
+    Responsive = Operational
 End Enum

@@ -35,7 +35,7 @@ Public Class PrivateTransferMessageReceivedEventArgs
         Get
             Return m_ServiceNumber
         End Get
-        Friend Set(value As Integer)
+        Set(value As Integer)
             m_ServiceNumber = value
         End Set
     End Property
@@ -44,7 +44,7 @@ Public Class PrivateTransferMessageReceivedEventArgs
         Get
             Return m_PrivateData
         End Get
-        Friend Set(value As Byte())
+        Set(value As Byte())
             m_PrivateData = value
         End Set
     End Property

@@ -126,5 +126,7 @@ Public Enum ProgramRequest
     ''' states, eventually to the Ready state. An external request must not encounter the Running state. Like Halt, Unload is an internal instruction to a 
     ''' program under execution.</remarks>
     Unload
+    ' Not yet read from the device; matches no BACnet value.
+    Unknown = -1
 
 End Enum

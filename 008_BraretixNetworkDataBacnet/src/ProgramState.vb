@@ -64,4 +64,6 @@ Public Enum ProgramState
     ''' <remarks>This state occurs after the program was halted with fatal errors, or externally commanded to UNLOAD, and releases its resources 
     ''' before entering either the Idle or the Ready state (depending upon fatal or intended unloading actions, respectively).</remarks>
     Unloading
+    ' Not yet read from the device; matches no BACnet value.
+    Unknown = -1
 End Enum

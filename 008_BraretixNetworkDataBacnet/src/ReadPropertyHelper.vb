@@ -120,6 +120,17 @@ Public MustInherit Class ReadPropertyHelper
     End Function
 
     ''' <summary>
+    ''' Rekeys results read elsewhere with the caller's references and checks them, as ReadObjectProperties does.
+    ''' </summary>
+    Protected Function GetAnalyzeResult(results As Dictionary(Of ObjectPropertyReference, Object), properties As IEnumerable(Of ObjectPropertyReference)) As Dictionary(Of ObjectPropertyReference, Object)
+        results = results.ToDictionary(Function(kp) properties.First(Function(prop) (prop.ObjectIdentifier = kp.Key.ObjectIdentifier) And (prop.PropertyIdentifier = kp.Key.PropertyIdentifier) And (prop.PropertyArrayIndex = kp.Key.PropertyArrayIndex)), Function(kp) kp.Value)
+        If results.Count > 0 AndAlso (ThrowErrorMode <> ReadPropertyErrorMode.DoNotThrow) Then
+            AnalyzeResults(results)
+        End If
+        Return results
+    End Function
+
+    ''' <summary>
     ''' ThrowIfAnyFailed throws if any value is an Error; ThrowIfAllFailed throws only if every
     ''' value is. Example: [value, Error] throws under the first and not the second.
     ''' </summary>

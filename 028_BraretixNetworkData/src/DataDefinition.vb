@@ -290,6 +290,24 @@ Public Class ConnectionStateChangedEventArgs
         m_Connected = connected
     End Sub
 
+    Public Sub New(connected As Boolean, networkObject As INetworkObject, hasError As Boolean, authenticationFailed As Boolean)
+        Me.New(connected, networkObject)
+        m_IsOnError = hasError
+        m_AuthenticationFailed = authenticationFailed
+    End Sub
+
+    Public ReadOnly Property IsOnError As Boolean
+        Get
+            Return m_IsOnError
+        End Get
+    End Property
+
+    Public ReadOnly Property AuthenticationFailed As Boolean
+        Get
+            Return m_AuthenticationFailed
+        End Get
+    End Property
+
 
     Public ReadOnly Property Connected As Boolean
         Get
@@ -306,6 +324,8 @@ Public Class ConnectionStateChangedEventArgs
 
     Private m_Connected As Boolean
     Private m_NetworkObject As INetworkObject
+    Private m_IsOnError As Boolean
+    Private m_AuthenticationFailed As Boolean
 End Class
 
 ''' <summary>

@@ -6,6 +6,9 @@ Namespace Tools
     ''' </summary>
     LittleEndian
     BigEndian
+    ' Short names some callers use for the same two orders.
+    Little = LittleEndian
+    Big = BigEndian
   End Enum
 
 End Namespace

@@ -4,6 +4,7 @@ Namespace Services
 		''' <summary>
 		''' Calls without forceRefresh do nothing once the service has been refreshed.
 		''' </summary>
+		<System.Runtime.CompilerServices.Extension()>
 		Public Sub Refresh(ByVal service As ISupportCaching)
 			Refresh(service, False)
 		End Sub
@@ -11,6 +12,7 @@ Namespace Services
 		''' <summary>
 		''' If refresh is forced, always refresh, else refresh only if the service has not been refreshed yet
 		''' </summary>
+		<System.Runtime.CompilerServices.Extension()>
 		Public Sub Refresh(ByVal service As ISupportCaching, forceRefresh As Boolean)
 			If forceRefresh OrElse Not service.IsRefreshed Then
 				service.RefreshInformation()
