@@ -454,6 +454,13 @@ Namespace Properties
       Me.NotifyValueChanging(prop, changeEvent)
     End Sub
 
+    ''' <summary>
+    ''' Twin of NotifyValueChanging; Public as other classes call it on a property they hold.
+    ''' </summary>
+    Public Overridable Sub NotifyValueChanged(ByVal prop As ObjectProperty, ByVal changeEvent As PropertyValueChangedEventArgs)
+      Me.NotifyPropertyValueChanged(prop, changeEvent)
+    End Sub
+
     Public Overridable Sub NotifyPropertyValueChanged(ByVal prop As ObjectProperty, ByVal changeEvent As PropertyValueChangedEventArgs) Implements IObjectPropertyContainer.NotifyPropertyValueChanged
       If (changeEvent Is Nothing) Then
         changeEvent = New PropertyValueChangedEventArgs(prop, prop.Value, prop.Value)
