@@ -195,7 +195,7 @@ Namespace Collections
 
 		End Sub
 
-		Public Sub Insert(ByVal index As Integer, ByVal value As T) Implements IList(Of T).Insert
+		Public Overridable Sub Insert(ByVal index As Integer, ByVal value As T) Implements IList(Of T).Insert
 
 			If Not Me.OnInserting(index, value) Then
 				Exit Sub

@@ -166,9 +166,9 @@ Namespace Properties
 
 #Region " Events "
 
-    Private Event ValueChanging As IObjectPropertyContainer.PropertyValueChangingEventHandler Implements IObjectPropertyContainer.PropertyValueChanging
-    Private Event ValueChanged As IObjectPropertyContainer.PropertyChangedEventHandler Implements IObjectPropertyContainer.PropertyChanged
-    Private Event ValueChangeCancelled As IObjectPropertyContainer.PropertyChangeCancelledEventHandler Implements IObjectPropertyContainer.PropertyChangeCancelled
+    Public Event ValueChanging As IObjectPropertyContainer.PropertyValueChangingEventHandler Implements IObjectPropertyContainer.PropertyValueChanging
+    Public Event ValueChanged As IObjectPropertyContainer.PropertyChangedEventHandler Implements IObjectPropertyContainer.PropertyChanged
+    Public Event ValueChangeCancelled As IObjectPropertyContainer.PropertyChangeCancelledEventHandler Implements IObjectPropertyContainer.PropertyChangeCancelled
 
 #End Region
 

@@ -36,6 +36,8 @@ Namespace Properties
     Invisible
     NonOperational
     [ReadOnly]
+    ReadWrite
+    Hidden
     View
   End Enum
 #End Region
