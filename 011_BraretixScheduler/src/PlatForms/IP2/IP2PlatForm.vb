@@ -888,7 +888,7 @@ Public Class IP2PlatForm
     ''' <summary>
     ''' A missing start or end date becomes a date whose fields are all 255.
     ''' </summary>
-    Private Function ReadDateRangeFromJsonNode(node As JObject) As DateRange
+    Private Function ReadDateRangeFromJsonNode(node As JObject) As Braretix.Network.Data.Bacnet.DateRange
         Dim startDateNode As JObject = Nothing
         If Not JsonTools.ReadIfAvailable(node, "start-date", startDateNode) Then
             startDateNode = New JObject()
@@ -903,7 +903,7 @@ Public Class IP2PlatForm
         Dim startDate = ReadDateFromJsonNode(startDateNode)
         Dim endDate = ReadDateFromJsonNode(endDateNode)
 
-        Dim range = New DateRange() With {
+        Dim range = New Braretix.Network.Data.Bacnet.DateRange() With {
         .StartDate = startDate,
         .EndDate = endDate
     }

@@ -16,7 +16,7 @@ Namespace Model.Data.Lon
             MyBase.New(value)
         End Sub
 
-        Public Sub New(ByVal value As Bacnet.DateInfo)
+        Public Sub New(ByVal value As Network.Data.Bacnet.DateInfo)
             MyBase.New(value)
         End Sub
 

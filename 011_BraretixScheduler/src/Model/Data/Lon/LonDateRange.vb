@@ -22,7 +22,7 @@ Namespace Model.Data.Lon
             MyBase.New(startdate, enddate)
         End Sub
 
-        Public Sub New(ByVal value As Bacnet.DateRange, ByVal offset As Integer)
+        Public Sub New(ByVal value As Network.Data.Bacnet.DateRange, ByVal offset As Integer)
             ' Both dates must already be LonDateInfo, or DirectCast throws InvalidCastException.
             Me.New(DirectCast(value.StartDate, LonDateInfo), DirectCast(value.EndDate, LonDateInfo))
         End Sub

@@ -14,7 +14,7 @@ Namespace Model.Data.Lon
             EventPriority = 16UI
         End Sub
 
-        Public Sub New(ByVal owner As LonSchedule, ByVal value As Bacnet.SpecialEvent)
+        Public Sub New(ByVal owner As LonSchedule, ByVal value As Network.Data.Bacnet.SpecialEvent)
             Me.New(owner)
             ' Only the period is taken from value, so priority stays 16.
             Period = New LonSpecialEventPeriod(value.Period)

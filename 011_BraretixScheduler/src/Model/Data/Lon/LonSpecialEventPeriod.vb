@@ -18,7 +18,7 @@ Namespace Model.Data.Lon
             MyBase.New(DirectCast(Id, CalendarReference))
         End Sub
 
-        Public Sub New(ByVal value As Bacnet.SpecialEventPeriod)
+        Public Sub New(ByVal value As Network.Data.Bacnet.SpecialEventPeriod)
             ' A calendar reference wins. The entry is copied only when the reference is Nothing.
             If value.CalendarReference IsNot Nothing Then
                 CalendarReference = DirectCast(value.CalendarReference, CalendarReference)

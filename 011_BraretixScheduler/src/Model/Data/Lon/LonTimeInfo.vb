@@ -10,7 +10,7 @@ Namespace Model.Data.Lon
             MyBase.New(hour, minute, second, hundredths)
         End Sub
 
-        Public Sub New(ByVal value As Bacnet.TimeInfo)
+        Public Sub New(ByVal value As Network.Data.Bacnet.TimeInfo)
             MyBase.New(value)
         End Sub
 

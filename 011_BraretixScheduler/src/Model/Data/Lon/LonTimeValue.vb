@@ -13,7 +13,7 @@ Namespace Model.Data.Lon
             MyBase.New(owner)
         End Sub
 
-        Public Sub New(ByVal owner As LonSchedule, ByVal value As Bacnet.TimeValue)
+        Public Sub New(ByVal owner As LonSchedule, ByVal value As Network.Data.Bacnet.TimeValue)
             Me.New(owner)
             Time = New LonTimeInfo(value.Time.Hour, value.Time.Minute, value.Time.Second, value.Time.Hundredths)
             Me.Value = value.Value

@@ -17,7 +17,7 @@ Namespace Model.Data.Lon
             End If
         End Sub
 
-        Public Sub New(ByVal owner As LonSchedule, ByVal value As Bacnet.WeekSchedule, ByVal offset As Integer)
+        Public Sub New(ByVal owner As LonSchedule, ByVal value As Network.Data.Bacnet.WeekSchedule, ByVal offset As Integer)
             Me.New(owner)
             Initialization(owner, value)
         End Sub
@@ -26,7 +26,7 @@ Namespace Model.Data.Lon
         ''' Replaces every day. Days are numbered in the order given, so the first is Sunday. Each
         ''' entry must be a LonDailySchedule, or the loop throws InvalidCastException.
         ''' </summary>
-        Public Sub Initialization(ByVal owner As LonSchedule, ByVal value As Bacnet.WeekSchedule)
+        Public Sub Initialization(ByVal owner As LonSchedule, ByVal value As Network.Data.Bacnet.WeekSchedule)
             Dim i = 0
             DaySchedules.Clear()
             For Each day As LonDailySchedule In value.DaySchedules
