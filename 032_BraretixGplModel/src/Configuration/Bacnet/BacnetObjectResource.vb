@@ -188,7 +188,7 @@ Namespace Configuration.Bacnet
 			End If
 		End Sub
 
-		Protected Overrides Sub OnPropertyChanged(e As System.ComponentModel.PropertyChangedEventArgs)
+		Protected Overrides Sub OnPropertyChanged(e As PropertyChangedEventArgs)
 			MyBase.OnPropertyChanged(e)
 
 			If Not m_ModifyingName AndAlso m_AutomaticRename AndAlso e.PropertyName = "Name" AndAlso Me.ResourceRenumberStatus <> ResourceRenumberStatus.IntermediateStep Then

@@ -38,7 +38,7 @@ Namespace Configuration.ShortStack
       ''' <summary>
       ''' Change of value period property
       ''' </summary>
-      Public ReadOnly Property CovPeriod As DrfConfigurationProperty
+      Public ReadOnly Property CovPeriod As DrfConfigurationProperty Implements INetworkVariableStatusResource.CovPeriod
          Get
             ' The key must match the name added in InitializeProperties; if the entry is missing
             ' or of another type, the cast or the lookup fails.
@@ -49,7 +49,7 @@ Namespace Configuration.ShortStack
       ''' <summary>
       ''' Change of value min send time property
       ''' </summary>
-      Public ReadOnly Property CovMinSendTime As DrfConfigurationProperty
+      Public ReadOnly Property CovMinSendTime As DrfConfigurationProperty Implements INetworkVariableStatusResource.CovMinSendTime
          Get
             Return DirectCast(Properties.Item("CovMinSendTime"), DrfConfigurationProperty)
          End Get
@@ -104,7 +104,7 @@ Namespace Configuration.ShortStack
          CovPeriod.Save()
       End Sub
 
-      Public Function GetCommonVariableName() As String
+      Public Function GetCommonVariableName() As String Implements INetworkVariableStatusResource.GetCommonVariableName
          Dim name = String.Empty
          If (DevicePlatform IsNot Nothing) Then
             ' Assumes the platform is a ShortStackPlatform whose template holds a
@@ -120,7 +120,7 @@ Namespace Configuration.ShortStack
          Return name
       End Function
 
-      Public Function GetCommonVariableFormat() As String
+      Public Function GetCommonVariableFormat() As String Implements INetworkVariableStatusResource.GetCommonVariableFormat
          Dim format = String.Empty
          If (DevicePlatform IsNot Nothing) Then
             ' Unlike GetCommonVariableName, this does not check the status for Nothing, so it

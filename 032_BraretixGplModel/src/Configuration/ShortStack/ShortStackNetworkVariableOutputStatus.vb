@@ -162,7 +162,7 @@ Namespace Configuration.ShortStack
       End Get
     End Property
 
-    Public ReadOnly Property NumberOfValuesPerNV As Integer
+    Public ReadOnly Property NumberOfValuesPerNV As Integer Implements INetworkVariableStatusResource.NumberOfValuesPerNV
       Get
         ' The / operator divides as Double and the result is rounded to Integer half-to-even, so 6
         ' nodes give 3, 7 give 4 and 5 give 2.
@@ -170,12 +170,12 @@ Namespace Configuration.ShortStack
       End Get
     End Property
 
-    Public ReadOnly Property CovPeriod As DrfConfigurationProperty
+    Public ReadOnly Property CovPeriod As DrfConfigurationProperty Implements INetworkVariableStatusResource.CovPeriod
       Get
         Return DirectCast(Me.Properties.Item("CovPeriod"), DrfConfigurationProperty)
       End Get
     End Property
-    Public ReadOnly Property CovMinSendTime As DrfConfigurationProperty
+    Public ReadOnly Property CovMinSendTime As DrfConfigurationProperty Implements INetworkVariableStatusResource.CovMinSendTime
       Get
         Return DirectCast(Me.Properties.Item("CovMinSendTime"), DrfConfigurationProperty)
       End Get
@@ -192,7 +192,7 @@ Namespace Configuration.ShortStack
 #End Region
 
 #Region "INetworkVariableStatusResource Members"
-    Public Function GetNetworkVariables() As INetworkVariable() Implements INetworkVariableStatusResource.GetNetworkVariables
+    Public Function GetNetworkVariables() As INetworkVariable() Implements INetworkVariableChangeableType.GetNetworkVariables
       ' Returns Nothing, not an empty array, when there is no device platform.
       If DevicePlatform Is Nothing Then
         Return Nothing
@@ -244,12 +244,12 @@ Namespace Configuration.ShortStack
 #End Region
 
 #Region "ISharedNetworkVariable Members"
-    Public Function GetCommonVariableName() As String
+    Public Function GetCommonVariableName() As String Implements INetworkVariableStatusResource.GetCommonVariableName
       ' Index 0 gives "nvoStatus01" and index 9 gives "nvoStatus10"; from index 99 on, the number
       ' has three digits.
       Return String.Format("nvoStatus{0:00}", Me.Index + 1)
     End Function
-    Public Function GetCommonVariableFormat() As String
+    Public Function GetCommonVariableFormat() As String Implements INetworkVariableStatusResource.GetCommonVariableFormat
       Return Type.TypeName
     End Function
 #End Region

@@ -17,19 +17,19 @@ Namespace Configuration.ShortStack
         ''' Each group here covers a single value, unlike the numeric (7) and boolean (124) groups.
         ''' </summary>
         Public Const NumberOfValuesPerGroup As Integer = 1
-        Public ReadOnly Property NumberOfValuesPerNV As Integer
+        Public ReadOnly Property NumberOfValuesPerNV As Integer Implements INetworkVariableStatusResource.NumberOfValuesPerNV
             Get
                 Return 1
             End Get
         End Property
 
-        Public ReadOnly Property CovPeriod As DrfConfigurationProperty
+        Public ReadOnly Property CovPeriod As DrfConfigurationProperty Implements INetworkVariableStatusResource.CovPeriod
             Get
                 Return DirectCast(Properties("CovPeriod"), DrfConfigurationProperty)
             End Get
         End Property
 
-        Public ReadOnly Property CovMinSendTime As DrfConfigurationProperty
+        Public ReadOnly Property CovMinSendTime As DrfConfigurationProperty Implements INetworkVariableStatusResource.CovMinSendTime
             Get
                 Return DirectCast(Properties("CovMinSendTime"), DrfConfigurationProperty)
             End Get
@@ -72,7 +72,7 @@ Namespace Configuration.ShortStack
             CovPeriod.Format = New Network.Data.Lon.TypeFormatInfo("SCPTmaxSendTime", lons.ProgramId)
         End Sub
 
-        Public Function GetCommonVariableName() As String
+        Public Function GetCommonVariableName() As String Implements INetworkVariableStatusResource.GetCommonVariableName
             Return "nvoSmrtButton"
         End Function
 

@@ -20,13 +20,13 @@ Public Class ShortStackSmartVueModuleCommonResource
     End Get
   End Property
 
-  Public ReadOnly Property CovPeriod As DrfConfigurationProperty
+  Public ReadOnly Property CovPeriod As DrfConfigurationProperty Implements INetworkVariableStatusResource.CovPeriod
     Get
       Return Properties("CovPeriod")
     End Get
   End Property
 
-  Public ReadOnly Property CovMinSendTime As DrfConfigurationProperty
+  Public ReadOnly Property CovMinSendTime As DrfConfigurationProperty Implements INetworkVariableStatusResource.CovMinSendTime
     Get
       Return Properties("CovMinSendTime")
     End Get

@@ -29,13 +29,13 @@ Namespace Configuration.ShortStack
 			End Get
 		End Property
 
-		Public ReadOnly Property CovPeriod As DrfConfigurationProperty
+		Public ReadOnly Property CovPeriod As DrfConfigurationProperty Implements INetworkVariableStatusResource.CovPeriod
 			Get
 				Return CType(Properties.Item("CovPeriod"), DrfConfigurationProperty)
 			End Get
 		End Property
 
-		Public ReadOnly Property CovMinSendTime As DrfConfigurationProperty
+		Public ReadOnly Property CovMinSendTime As DrfConfigurationProperty Implements INetworkVariableStatusResource.CovMinSendTime
 			Get
 				Return CType(Properties.Item("CovMinSendTime"), DrfConfigurationProperty)
 			End Get
