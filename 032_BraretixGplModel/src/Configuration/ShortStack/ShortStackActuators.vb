@@ -275,7 +275,7 @@ Namespace Configuration.ShortStack
 		''' negative value, or anything above 100 reads as not manual, including the 163.835 that
 		''' Write sends.
 		''' </summary>
-		Public Function IsManual(ByVal forceRefresh As Boolean) As Boolean
+		Public Function IsManual(ByVal forceRefresh As Boolean) As Boolean Implements INetworkVariableModifiableValue.IsManual
 
 			Dim isInManual As Boolean = False
 			Dim controlVariable As INetworkVariable = GetControlNetworkVariable()
@@ -293,14 +293,14 @@ Namespace Configuration.ShortStack
 			Return isInManual
 		End Function
 
-		Public Function Read(ByVal forceRefresh As Boolean) As Object
+		Public Function Read(ByVal forceRefresh As Boolean) As Object Implements INetworkVariableModifiableValue.Read
 			Return CType(GetControlNetworkVariable(), ILonDataObject).Value
 		End Function
 
 		''' <summary>
 		''' When modeIsManual is False, the value argument is ignored.
 		''' </summary>
-		Public Sub Write(ByVal value As Double, ByVal modeIsManual As Boolean)
+		Public Sub Write(ByVal value As Double, ByVal modeIsManual As Boolean) Implements INetworkVariableModifiableValue.Write
 			If modeIsManual Then
 				CType(GetControlNetworkVariable(), ILonDataObject).Value = value
 			Else

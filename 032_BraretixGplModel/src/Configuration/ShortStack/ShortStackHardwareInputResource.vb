@@ -1309,11 +1309,11 @@ Namespace Configuration.ShortStack
 
 #End Region
         ''' <since>Braretix.GplModel-1.0.0.0c</since>
-        Public Sub Write(value As Double, modeIsManual As Boolean)
+        Public Sub Write(value As Double, modeIsManual As Boolean) Implements INetworkVariableModifiableValue.Write
             ShortStackObjectResourceModifyHelper.Write(DirectCast(Me.DevicePlatform, ShortStackPlatform), Me, value, modeIsManual)
         End Sub
         ''' <since>Braretix.GplModel-1.2.0.0</since>
-        Public Function Read(forceRefresh As Boolean) As Object
+        Public Function Read(forceRefresh As Boolean) As Object Implements INetworkVariableModifiableValue.Read
             Dim hardwareNv = GetCommonNetworkVariable()
 
             If forceRefresh Then
@@ -1326,7 +1326,7 @@ Namespace Configuration.ShortStack
             Return DirectCast(hardwareNv, ILonDataObject).RootFieldNode.Nodes(indexInArray).Value
         End Function
         ''' <since>Braretix.GplModel-1.2.0.0</since>
-        Public Function IsManual(forceRefresh As Boolean) As Boolean
+        Public Function IsManual(forceRefresh As Boolean) As Boolean Implements INetworkVariableModifiableValue.IsManual
             Dim hardwareNv = GetCommonNetworkVariable()
 
             If forceRefresh Then

@@ -779,11 +779,11 @@ Namespace Configuration.ShortStack
             Return numberOfItems
         End Function
 
-        Public Overloads Sub Write(value As Double, modeIsManual As Boolean)
+        Public Overloads Sub Write(value As Double, modeIsManual As Boolean) Implements INetworkVariableModifiableValue.Write
             ShortStackObjectResourceModifyHelper.Write(DevicePlatform, Me, value, modeIsManual)
         End Sub
 
-        Public Function Read(forceRefresh As Boolean) As Object
+        Public Function Read(forceRefresh As Boolean) As Object Implements INetworkVariableModifiableValue.Read
             Dim commonNv = GetCommonNetworkVariable()
             If forceRefresh Then
                 commonNv.Refresh()
@@ -797,7 +797,7 @@ Namespace Configuration.ShortStack
             Return CType(commonNv.RootFieldNode.Nodes(position), ObjectProperty).Value
         End Function
 
-        Public Function IsManual(forceRefresh As Boolean) As Boolean
+        Public Function IsManual(forceRefresh As Boolean) As Boolean Implements INetworkVariableModifiableValue.IsManual
             Dim commonNv = GetCommonNetworkVariable()
             If forceRefresh Then
                 commonNv.Refresh()

@@ -210,7 +210,7 @@ Namespace Configuration.ShortStack
         ''' nv is Nothing and ChangeFormat throws. The format change lets the fields be addressed by
         ''' position.
         ''' </summary>
-        Public Function GetCommonNetworkVariable() As INetworkVariable Implements ICommonResourceAssociation.GetCommonNetworkVariable
+        Public Function GetCommonNetworkVariable() As INetworkVariable
             Dim lonService As ILonService = DevicePlatform.Device.GetService(Of ILonService)()
             Dim nv As INetworkVariable = CType(CType(lonService.LonMarkObjects("Program"), ILonObject).GetObjectFromQuery("NetworkVariables:ProgrammaticName=" & CommonOutputVariableName, False), INetworkVariable)
             nv.ChangeFormat(New TypeFormatInfo(GetCommonResource().GetCommonVariableFormat(), FileScope.ApplicationLayer, lonService.ProgramId))
@@ -243,7 +243,7 @@ Namespace Configuration.ShortStack
             Return returnValue
         End Function
 
-        Public ReadOnly Property CommonOutputVariableName As String Implements ICommonResourceAssociation.CommonOutputVariableName
+        Public ReadOnly Property CommonOutputVariableName As String
             Get
                 Return GetCommonResource().GetCommonVariableName()
             End Get
@@ -306,7 +306,7 @@ Namespace Configuration.ShortStack
         ''' This must be called before InternalSetupResource runs, because the flag is checked
         ''' there.
         ''' </summary>
-        Public Sub SetupSynchronizationManagerResource() Implements ISynchronizationManagerResource.SetupResource
+        Public Sub SetupSynchronizationManagerResource() Implements ISynchronizationManagerResource.SetupSynchronizationManagerResource
             m_IsStub = True
         End Sub
 #End Region

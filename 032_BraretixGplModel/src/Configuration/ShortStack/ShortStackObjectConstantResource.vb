@@ -30,8 +30,8 @@ Namespace Configuration.ShortStack
 
 #Region " Public Properties "
 
-        Public MustOverride ReadOnly Property Value As TreeNodeBase Implements IControllerSpecificValue.Value
-        Public MustOverride ReadOnly Property ValueType As ModifiableValueType Implements IControllerSpecificValue.ValueType
+        Public MustOverride ReadOnly Property Value As TreeNodeBase
+        Public MustOverride ReadOnly Property ValueType As ModifiableValueType
 
         Public ReadOnly Property InitialValue As ScalarProperty
             Get
@@ -63,10 +63,10 @@ Namespace Configuration.ShortStack
 
 #Region " Public Methods "
 
-        Public MustOverride Function ReadValue(forceRefresh As Boolean) As Double Implements IControllerSpecificValue.ReadValue
-        Public MustOverride Sub WriteValue(ByVal value As Double) Implements IControllerSpecificValue.WriteValue
-        Public MustOverride Function GetConfigurationProperty() As IConfigurationProperty Implements IControllerSpecificValue.GetConfigurationProperty
-        Public MustOverride Function GetNodeIndex() As Integer Implements IControllerSpecificValue.GetNodeIndex
+        Public MustOverride Function ReadValue(forceRefresh As Boolean) As Double
+        Public MustOverride Sub WriteValue(ByVal value As Double)
+        Public MustOverride Function GetConfigurationProperty() As IConfigurationProperty
+        Public MustOverride Function GetNodeIndex() As Integer
 
 #End Region
 

@@ -18,7 +18,7 @@ Namespace Configuration.ShortStack
         Public MustOverride Overloads Sub Write(value As Double, modeIsManual As Boolean) Implements INetworkVariableModifiableValue.Write
         Public MustOverride Overloads Function Read(forceRefresh As Boolean) As Object Implements INetworkVariableModifiableValue.Read
         Public MustOverride Overloads Function IsManual(forceRefresh As Boolean) As Boolean Implements INetworkVariableModifiableValue.IsManual
-        Public MustOverride Overloads Function GetNetworkVariable() As INetworkVariable Implements INetworkVariableModifiableValue.GetNetworkVariable
+        Public MustOverride Overloads Function GetNetworkVariable() As INetworkVariable
 
         Public ReadOnly Property DefaultValue As ScalarProperty
             Get

@@ -108,25 +108,25 @@ Namespace Configuration.ShortStack
             End Get
         End Property
 
-        Public ReadOnly Property CovMinSendTime As DrfConfigurationProperty Implements ICommonResourceAssociation.CovMinSendTime
+        Public ReadOnly Property CovMinSendTime As DrfConfigurationProperty
             Get
                 Return GetCommonResource().CovMinSendTime
             End Get
         End Property
 
-        Public ReadOnly Property CovPeriod As DrfConfigurationProperty Implements ICommonResourceAssociation.CovPeriod
+        Public ReadOnly Property CovPeriod As DrfConfigurationProperty
             Get
                 Return GetCommonResource().CovPeriod
             End Get
         End Property
 
-        Public ReadOnly Property OutputVariableName As String Implements ISynchronizationManagerResource.OutputVariableName
+        Public ReadOnly Property OutputVariableName As String
             Get
                 Return GetCommonResource().GetCommonVariableName()
             End Get
         End Property
 
-        Public ReadOnly Property OutputVariableFormat As String Implements ISynchronizationManagerResource.OutputVariableFormat
+        Public ReadOnly Property OutputVariableFormat As String
             Get
                 Return GetCommonResource().GetCommonVariableFormat()
             End Get
@@ -266,7 +266,7 @@ Namespace Configuration.ShortStack
 
         End Function
 
-        Public Function GetCommonNetworkVariable() As INetworkVariable Implements ICommonResourceAssociation.GetCommonNetworkVariable
+        Public Function GetCommonNetworkVariable() As INetworkVariable
             Dim lonService = DevicePlatform.Device.GetService(Of ILonService)
             Dim nv = DirectCast(DirectCast(lonService.LonMarkObjects("Program"), ILonObject).GetObjectFromQuery("NetworkVariables:ProgrammaticName=" & GetCommonResource.GetCommonVariableName, False), INetworkVariable) 'For Sync Manager, always holding a SNVT_temp_p since it's a common out resource
             ' The format is reapplied on every call, so the returned variable always matches the

@@ -149,7 +149,7 @@ Public Class ShortStackSmartButtonResource
     End Get
   End Property
 
-  Public Function IsManual(forceRefresh As Boolean) As Boolean
+  Public Function IsManual(forceRefresh As Boolean) As Boolean Implements INetworkVariableModifiableValue.IsManual
     Dim nv = GetCommonNetworkVariable()
     If forceRefresh Then
       CType(nv, Network.Data.Lon.ILonDataObject).Refresh()

@@ -677,7 +677,7 @@ Namespace Configuration.ShortStack
 		End Property
 
 		' Determine if the common network variable has the bit corresponding to this channel set (true) or reset (false) 
-		Public Function IsManual(forceRefresh As Boolean) As Boolean
+		Public Function IsManual(forceRefresh As Boolean) As Boolean Implements INetworkVariableModifiableValue.IsManual
 			' Look if the common network variable has the bit corresponding to this channel set (true) or reset (false) 
 			Dim networkVariable As Network.Data.Lon.INetworkVariable = Me.GetCommonNetworkVariable()
 			If forceRefresh Then

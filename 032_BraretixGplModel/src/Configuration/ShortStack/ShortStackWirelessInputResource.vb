@@ -789,7 +789,7 @@ Namespace Configuration.ShortStack
         End Function
 
 
-        Public Function GetNetworkVariable() As INetworkVariable Implements INetworkVariableModifiableValue.GetNetworkVariable
+        Public Function GetNetworkVariable() As INetworkVariable
             Dim service = DevicePlatform.Device.GetService(Of ILonService)()
             ' The variable is looked up by the common resource's programmatic name and
             ' re-formatted on every call, so Read and IsManual each build it again.
@@ -832,7 +832,7 @@ Namespace Configuration.ShortStack
         End Function
 
 
-        Public Sub SetupSynchronizationManagerResource()
+        Public Sub SetupSynchronizationManagerResource() Implements ISynchronizationManagerResource.SetupSynchronizationManagerResource
             ' Marks this instance as a stub, so setup does not link it to a common resource.
             m_IsStub = True
         End Sub

@@ -333,7 +333,7 @@ Namespace Configuration.ShortStack.Variables
             End If
         End Sub
 
-        Public Sub WriteValueToDevice(platform As Platforms.Platform)
+        Public Sub WriteValueToDevice(platform As Platforms.Platform) Implements ILiveVariable.WriteValueToDevice
             ' Read-only variables are never written, and no error is raised.
             If [ReadOnly].Value Then
                 Exit Sub

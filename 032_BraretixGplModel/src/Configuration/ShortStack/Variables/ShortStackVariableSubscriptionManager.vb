@@ -39,7 +39,7 @@ Namespace Configuration.ShortStack.Variables
         End Property
 
         Private m_Enabled As Boolean = True
-        Public Property Enabled As Boolean
+        Public Property Enabled As Boolean Implements IPropertySubscriptionManager.Enabled
             Get
                 Return Me.m_Enabled
             End Get
