@@ -109,7 +109,7 @@ Namespace Shapes.Blocks.Bacnet
         ''' Indicates if we use dynamic port creation
         ''' </summary>
         <Browsable(False)>
-        Public ReadOnly Property UseDynamicPortCreation As Boolean
+        Public ReadOnly Property UseDynamicPortCreation As Boolean Implements IDynamicIOBlock.UseDynamicPortCreation
             Get
                 ' Always False. The full port set is built once in CreatePorts, and later changes
                 ' only alter visibility and program-only state, never the set of ports.

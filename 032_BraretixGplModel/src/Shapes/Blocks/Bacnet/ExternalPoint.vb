@@ -164,7 +164,7 @@ Namespace Shapes.Blocks.Bacnet
         End Property
 
         <Browsable(False)>
-        Public ReadOnly Property UseDynamicPortCreation As Boolean
+        Public ReadOnly Property UseDynamicPortCreation As Boolean Implements IDynamicIOBlock.UseDynamicPortCreation
             Get
                 Return False
             End Get
