@@ -54,6 +54,14 @@ Namespace Lon
         ResetCustomLimits = 32
         RefreshSourceValueBefore = 64
         SaveAfter = 128
+        ' The same flags under the names the REST data objects use.
+        RawFormat = ChangeFormat
+        CopyFormat = ChangeFormatPermanent
+        CopyRootFieldLimits = ResetCustomLimits
+        Refresh = RefreshSourceValueBefore
+        Value = CopyValue
+        RawValue = CopyRawValue
+        Save = SaveAfter
     End Enum
 
     Public Enum ExplicitMessageType

@@ -5,7 +5,7 @@ Namespace Lon
     ''' Fills a network object collection with one child per XML node matched by ChildrenQuery under
     ''' ParentXmlNode.
     ''' </summary>
-    Friend Class LonXmlEntityCollectionLoader
+    Public Class LonXmlEntityCollectionLoader
         Implements INetworkObjectCollectionLoader
 
         Private m_ParentXmlNode As XmlNode

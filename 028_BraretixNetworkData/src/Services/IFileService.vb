@@ -3,6 +3,7 @@ Namespace Services
         Inherits IService
 
         Sub WriteFile(ByVal path As String, ByVal data As Byte())
+        Sub WriteFile(ByVal path As String, ByVal data As Byte(), ByVal startPosition As Integer)
 
         Function ReadFile(ByVal path As String) As Byte()
 

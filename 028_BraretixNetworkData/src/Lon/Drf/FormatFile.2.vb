@@ -338,7 +338,7 @@ Public Class UnknownTreeNode
     ''' <summary>
     ''' Node info and the raw value buffer are resized together so their sizes stay equal.
     ''' </summary>
-    Friend Sub SetSize(size As Integer)
+    Public Sub SetSize(size As Integer)
         NodeInfo.Size = size
         RawValueHolder.SetSize(size)
 

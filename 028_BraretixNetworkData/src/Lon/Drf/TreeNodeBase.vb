@@ -528,7 +528,7 @@ Namespace Lon.Drf
         ''' <param name="rawValue">The raw value information containing the new raw byte to apply</param>
         ''' <param name="saveAfter">Indicates that the node's value needs to be saved after reflected the changes.</param>
         ''' <param name="performValidation">Validates the new raw value before applying the changes.</param>
-        Friend Sub InternalSetRawValue(rawValue As Byte(), saveAfter As Boolean, performValidation As Boolean)
+        Public Sub InternalSetRawValue(rawValue As Byte(), saveAfter As Boolean, performValidation As Boolean)
             ' The array is wrapped with index 0 at this node's first byte, which is why ByteOffset
             ' is passed as the start index.
             Dim info As New RawValueHolder(rawValue)
@@ -692,7 +692,7 @@ Namespace Lon.Drf
             End If
         End Sub
 
-        Friend Sub SetOwnerEntity(entity As DataEntity)
+        Public Sub SetOwnerEntity(entity As DataEntity)
             m_OwnerEntity = entity
         End Sub
 

@@ -5,5 +5,7 @@ Namespace Lon.Drf
 Public Enum TypeTreeSource
     ConfigurationProperty = 0
     NetworkVariable
+    ' The configuration property tree holds the full type; some callers name it so.
+    FullType = ConfigurationProperty
 End Enum
 End Namespace
