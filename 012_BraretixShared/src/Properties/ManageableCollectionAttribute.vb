@@ -72,6 +72,8 @@ Namespace Properties
                 m_Static = value
             End Set
         End Property
+
+        Public Property ElementsName() As String
         ''' <summary>
         ''' Creates a new instance of the attribute.
         ''' </summary>

@@ -68,6 +68,10 @@ Namespace Properties
 			MyBase.New()
 		End Sub
 
+		Public Sub New(canConvertMethodName As String, convertMethodName As String)
+			Me.New(canConvertMethodName, convertMethodName, False)
+		End Sub
+
 		Public Sub New(canConvertMethodName As String, convertMethodName As String, [static] As Boolean)
 			MyBase.New()
 

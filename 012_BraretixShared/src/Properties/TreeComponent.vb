@@ -214,7 +214,12 @@ Public MustInherit Class TreeNodeComponent(Of T As {ITreeNode(Of T), IObjectProp
     End Property
 
     Private Sub ITreeNode_SetTree(ByVal tree As ITree(Of T)) Implements ITreeNode(Of T).SetTree
+        Dim oldTree As ITree(Of T) = m_Tree
         m_Tree = tree
+        If oldTree IsNot tree Then Me.OnTreeChanged(oldTree, tree)
+    End Sub
+
+    Protected Overridable Sub OnTreeChanged(ByVal oldTree As ITree(Of T), ByVal newTree As ITree(Of T))
     End Sub
 
     Public Overridable ReadOnly Property ParentNode As ITreeNode(Of T) Implements ITreeNode(Of T).ParentNode
@@ -224,7 +229,12 @@ Public MustInherit Class TreeNodeComponent(Of T As {ITreeNode(Of T), IObjectProp
     End Property
 
     Private Sub ITreeNode_SetParentNode(ByVal node As ITreeNode(Of T)) Implements ITreeNode(Of T).SetParentNode
+        Dim oldParent As ITreeNode(Of T) = m_ParentNode
         m_ParentNode = node
+        If oldParent IsNot node Then Me.OnParentNodeChanged(oldParent, node)
+    End Sub
+
+    Protected Overridable Sub OnParentNodeChanged(ByVal oldParent As ITreeNode(Of T), ByVal newParent As ITreeNode(Of T))
     End Sub
 
     Private m_Tree As ITree(Of T)
