@@ -9,6 +9,12 @@ Namespace Lon
     Public Interface IConfigurationProperty
         Inherits ILonDataObject
 
+#Region "Properties"
+        ReadOnly Property Elements As List(Of IConfigurationPropertyElement)
+        ReadOnly Property TypeInherited As Boolean
+        ReadOnly Property DefaultValue As Byte()
+#End Region
+
 #Region "Methods"
         ''' <summary>
         ''' Refreshes the property value from the device.

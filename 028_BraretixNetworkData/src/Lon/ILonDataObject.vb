@@ -21,6 +21,17 @@ Namespace Lon
         Event ValueChanged(sender As Object, e As EventArgs)
 #End Region
 
+#Region "Properties"
+        ReadOnly Property Format As TypeFormatInfo
+        Property Value As Object
+        Property RawValue As Byte()
+        ReadOnly Property RootFieldNode As TreeNodeBase
+        ReadOnly Property RootFieldCreated As Boolean
+        ReadOnly Property [ReadOnly] As Boolean
+        ReadOnly Property MaxLength As Integer
+        ReadOnly Property Length As Integer
+#End Region
+
 #Region "Methods"
         ''' <summary>
         ''' Gets a Drf field.
