@@ -469,7 +469,7 @@ Namespace Lon.Drf
                 Return MyBase.GetValue()
             End If
             Dim newValue As Double = CDbl(MyBase.GetValue())
-            Dim entity As DataEntity = OwnerEntity
+            Dim entity = OwnerEntity
             If Format IsNot Nothing AndAlso Format.ConversionInfo IsNot Nothing Then
                 If IsRoot Then
                     newValue = Format.ConversionInfo.ConvertValueFromBase(newValue)

@@ -23,7 +23,7 @@ Namespace Lon.Drf
         Private m_NodeInfo As NodeInfo
         Private m_RawValue As RawValueHolder
         Private m_ByteOffset As Int32 = -1
-        Private m_OwnerEntity As DataEntity
+        Private m_OwnerEntity As Object
         Private m_InValueUpdate As Boolean
         Private m_Format As TypeFormatInfo
 
@@ -169,7 +169,7 @@ Namespace Lon.Drf
         ''' <summary>
         ''' Returns the prodabase entity wich this node belongs to
         ''' </summary>
-        Public ReadOnly Property OwnerEntity As DataEntity
+        Public ReadOnly Property OwnerEntity As Object
             Get
                 If IsRoot Then
                     Return m_OwnerEntity
@@ -653,7 +653,7 @@ Namespace Lon.Drf
         Public Sub AddNode(ByVal node As TreeNodeBase)
             ' Structure changes are refused once the entity is bound to a network. InternalAddNode
             ' skips this check.
-            If ((Me.OwnerEntity IsNot Nothing) AndAlso (Me.OwnerEntity.Network IsNot Nothing)) Then
+            If ((TypeOf Me.OwnerEntity Is DataEntity) AndAlso (Me.OwnerEntity.Network IsNot Nothing)) Then
                 Throw New InvalidOperationException("A node can be added only into unbound entities.")
             End If
 
@@ -679,7 +679,7 @@ Namespace Lon.Drf
             ' When the synchronizer needs marshalling, the same method is invoked again on its
             ' thread. There InvokeRequired is False, so the event is raised and bubbled exactly
             ' once.
-            If ((Me.OwnerEntity IsNot Nothing) AndAlso
+            If ((TypeOf Me.OwnerEntity Is DataEntity) AndAlso
                 (Me.OwnerEntity.ObjectServer IsNot Nothing) AndAlso
                 (Me.OwnerEntity.ObjectServer.Synchronizer IsNot Nothing) AndAlso
                 (Me.OwnerEntity.ObjectServer.Synchronizer.InvokeRequired)) Then
@@ -692,7 +692,7 @@ Namespace Lon.Drf
             End If
         End Sub
 
-        Public Sub SetOwnerEntity(entity As DataEntity)
+        Public Sub SetOwnerEntity(entity As Object)
             m_OwnerEntity = entity
         End Sub
 
