@@ -18,7 +18,7 @@ namespace Braretix.Network.Data.Rest.Services
                     return new RestServiceCreator();
 
                 case 2:
-                    return new V2.RestServiceCreator();
+                    return new V2.IP.RestServiceCreator();
 
                 default:
                     throw new NotSupportedException(string.Format("REST API v{0} services are not supported.", restApiVersion));
