@@ -27,6 +27,16 @@ Namespace Properties
         Implements ICloneable
         Implements IBatchUpdatable
         Implements IPropertyValidationHandler
+        Implements IOwnedObject
+
+        ''' <summary>
+        ''' The object owning this component; Nothing unless a derived class knows it.
+        ''' </summary>
+        Protected Overridable ReadOnly Property IOwnedObject_Owner As Object Implements IOwnedObject.Owner
+            Get
+                Return Nothing
+            End Get
+        End Property
 
 #Region " ICustomTypeDescriptor "
 

@@ -11,6 +11,13 @@ Public Class TreeComponent(Of T As {ITreeNode(Of T), IObjectPropertyContainer})
     Implements ITree(Of T)
     Implements ITreeChanged(Of T)
 
+    Public Sub New()
+    End Sub
+
+    Protected Sub New(ByVal info As System.Runtime.Serialization.SerializationInfo, ByVal context As System.Runtime.Serialization.StreamingContext)
+        MyBase.New(info, context)
+    End Sub
+
     Public Event NodeAdded(ByVal sender As Object, ByVal e As TreeNodeEventArgs(Of T)) Implements ITreeChanged(Of T).NodeAdded
     Public Event NodeRemoved(ByVal sender As Object, ByVal e As TreeNodeEventArgs(Of T)) Implements ITreeChanged(Of T).NodeRemoved
 
@@ -93,6 +100,22 @@ End Class
 Public MustInherit Class TreeNodeComponent(Of T As {ITreeNode(Of T), IObjectPropertyContainer})
     Inherits Component
     Implements ITreeNode(Of T)
+
+    Public Sub New()
+    End Sub
+
+    Protected Sub New(ByVal info As System.Runtime.Serialization.SerializationInfo, ByVal context As System.Runtime.Serialization.StreamingContext)
+        MyBase.New(info, context)
+    End Sub
+
+    ''' <summary>
+    ''' A node is owned by its parent container.
+    ''' </summary>
+    Protected Overrides ReadOnly Property IOwnedObject_Owner As Object
+        Get
+            Return Me.ParentContainer
+        End Get
+    End Property
 
     <ReadOnlyProperty(True)>
     Public Overridable ReadOnly Property ChildNodesProp As GenericProperty(Of TreeNodeComponentCollection(Of T))

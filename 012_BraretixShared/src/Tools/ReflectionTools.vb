@@ -196,5 +196,17 @@ Namespace Tools
             Return depth
         End Function
 
+
+        ''' <summary>
+        ''' The types of the assembly that load; the ones that fail with a ReflectionTypeLoadException are skipped.
+        ''' </summary>
+        Public Shared Function GetAssemblyLoadableTypes(ByVal asm As Assembly) As Type()
+            Try
+                Return asm.GetTypes()
+            Catch ex As ReflectionTypeLoadException
+                Return ex.Types.Where(Function(t) t IsNot Nothing).ToArray()
+            End Try
+        End Function
+
     End Class
 End Namespace

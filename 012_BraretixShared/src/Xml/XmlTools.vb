@@ -98,6 +98,22 @@ Namespace Xml
       Else : node.Value = CType(value, String)
       End If
     End Sub
+
+    ''' <summary>
+    ''' Inserts a new attribute at the given zero-based index of the node's attributes; an index
+    ''' at or past the count appends.
+    ''' </summary>
+    Public Shared Sub InsertAttribute(ByVal attributeName As String, _
+                                      ByVal toNode As XmlNode, _
+                                      ByVal value As Object, _
+                                      Optional ByVal index As Integer = 0)
+      Dim attRef As XmlAttribute = toNode.OwnerDocument.CreateAttribute(attributeName)
+      attRef.Value = value
+      If index < toNode.Attributes.Count Then
+        toNode.Attributes.InsertBefore(attRef, toNode.Attributes(index))
+      Else : toNode.Attributes.Append(attRef)
+      End If
+    End Sub
 #End Region
 
 #Region "Methods to handle element information in an Xml document"
