@@ -90,7 +90,7 @@ Namespace Configuration.Bacnet
             ConfigurationData.CanBeSerialized = False
         End Sub
 
-        Protected Overrides Sub WriteDataPropertyToStream(ByVal stream As System.IO.MemoryStream, ByVal prop As Braretix.Gpl.Model.ResourceProperty)
+        Protected Overrides Sub WriteDataPropertyToStream(ByVal stream As System.IO.MemoryStream, ByVal prop As Braretix.Gpl.Model.Configuration.ResourceProperty)
             ' Compiled for the device platform just before writing, so the stream reflects the
             ' holder's current state.
             If (prop Is ConfigurationData) Then

@@ -479,7 +479,7 @@ Namespace Configuration.ShortStack
 
 #Region "OnPropertyValueChanged"
 
-		Protected Function ShouldHandleChange(e As Resources.ResourcePropertyChangedEventArgs) As Boolean
+		Protected Function ShouldHandleChange(e As Configuration.ResourcePropertyChangedEventArgs) As Boolean
 			' If we're already updating properties manually, we leave the function
 			If m_ManualChange Then
 				Return False
@@ -499,7 +499,7 @@ Namespace Configuration.ShortStack
 			Return True
 		End Function
 
-		Protected Overrides Sub OnResourcePropertyChanged(e As Resources.ResourcePropertyChangedEventArgs)
+		Protected Overrides Sub OnResourcePropertyChanged(e As Configuration.ResourcePropertyChangedEventArgs)
 			' Handle the non-XOR case 
 			If ShouldHandleChange(e) Then
 				Try
@@ -575,7 +575,7 @@ Namespace Configuration.ShortStack
 
 #Region "GetConfigurationData"
 
-		Public Overrides Function GetConfigurationData() As Resources.IResourceConfigurationData
+		Public Overrides Function GetConfigurationData() As Configuration.IResourceConfigurationData
 			' Reload from the module description first, so the values copied below reflect the
 			' current module file.
 			ReadSunblindOutputConfigurationFromFile()

@@ -46,7 +46,7 @@ Namespace Configuration.Common.Variables
         Dim instance = ObjectToWrite.ObjectInstance.Value
         ' A local-device device object is written with the universal identifier instead of its own
         ' instance, e.g. "OBJECT_DEVICE,4194303".
-        If ObjectToWrite.UseLocalDevice.Value AndAlso ObjectToWrite.ObjectType.Value = netdat.ObjectType.OBJECT_DEVICE Then
+        If ObjectToWrite.UseLocalDevice.Value AndAlso ObjectToWrite.ObjectType.Value = netdat.ObjectType.Device Then
           instance = BacnetObjectReference.DeviceUniversalIdentifier
         End If
 
@@ -111,7 +111,7 @@ Namespace Configuration.Common.Variables
         Return DirectCast(Properties("DeviceInstance"), GenericProperty(Of Integer))
       End Get
     End Property
-    <DisplayName("Object type"), DefaultValue(netdat.ObjectType.OBJECT_ANALOG_VALUE), CustomEnumProvider("", False, False, True), ValueRepresentationAttribute(ValueRepresentation.Name)>
+    <DisplayName("Object type"), DefaultValue(netdat.ObjectType.AnalogValue), CustomEnumProvider("", False, False, True), ValueRepresentationAttribute(ValueRepresentation.Name)>
     ReadOnly Property ObjectType As GenericProperty(Of ObjectType)
       Get
         Return DirectCast(Properties("ObjectType"), GenericProperty(Of ObjectType))
@@ -123,7 +123,7 @@ Namespace Configuration.Common.Variables
         Return DirectCast(Properties("ObjectInstance"), GenericProperty(Of Integer))
       End Get
     End Property
-    <DisplayName("Property identifier"), CustomEnumProvider("OnGetPropertyIdentifiersForObject", False, True, True), DefaultValue(netdat.PropertyIdentifier.PROP_PRESENT_VALUE), ValueRepresentationAttribute(ValueRepresentation.Name)>
+    <DisplayName("Property identifier"), CustomEnumProvider("OnGetPropertyIdentifiersForObject", False, True, True), DefaultValue(netdat.PropertyIdentifier.PresentValue), ValueRepresentationAttribute(ValueRepresentation.Name)>
     ReadOnly Property PropertyIdentifier As GenericProperty(Of PropertyIdentifier)
       Get
         Return DirectCast(Properties("PropertyIdentifier"), GenericProperty(Of PropertyIdentifier))
@@ -183,8 +183,8 @@ Namespace Configuration.Common.Variables
     Public Function ToObjectPropertyReference(deviceInstance As Integer) As ObjectPropertyReference
 
       Dim oid As ObjectIdentifier
-      If UseLocalDevice.Value AndAlso ObjectType.Value = netdat.ObjectType.OBJECT_DEVICE Then
-        oid = New ObjectIdentifier(netdat.ObjectType.OBJECT_DEVICE, deviceInstance)
+      If UseLocalDevice.Value AndAlso ObjectType.Value = netdat.ObjectType.Device Then
+        oid = New ObjectIdentifier(netdat.ObjectType.Device, deviceInstance)
       Else
         oid = New ObjectIdentifier(ObjectType.Value, ObjectInstance.Value)
       End If

@@ -10,7 +10,7 @@ Namespace Configuration.Common.Variables
   ''' units or enumeration states taken from the resource format.
   ''' </summary>
   Public Class LiveBacnetVariableCreationHelper
-    Private Shared DefaultPropertyIdentifier As PropertyIdentifier = PropertyIdentifier.PROP_PRESENT_VALUE
+    Private Shared DefaultPropertyIdentifier As PropertyIdentifier = PropertyIdentifier.PresentValue
     Public Shared Function CreateVariableFromResource(resource As ResourceUsageInfo, variableName As String) As LiveBacnetVariable
 
       Return CreateVariableFromResource(resource, DefaultPropertyIdentifier, variableName)
