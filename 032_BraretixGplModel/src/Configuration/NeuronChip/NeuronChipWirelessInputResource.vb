@@ -1,6 +1,6 @@
 Imports Braretix.Gpl.Info.Resources
 Imports Braretix.Network.Data
-Imports Braretix.Network.Data.Drf
+Imports Braretix.Network.Data.Lon.Drf
 Imports System.Runtime.Serialization
 Imports Braretix.Network.Data.Lon
 Imports Braretix.Network.Data.Lon.Unbound
