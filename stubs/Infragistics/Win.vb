@@ -805,6 +805,16 @@ Namespace Infragistics.Win
     End Interface
 
     ''' <summary>An editor that edits a value inside another control (a cell, an appointment).</summary>
+    Public Class BeforeExitEditModeEventArgs
+        Inherits CancelEventArgs
+        Public Sub New(forceExit As Boolean, applyChanges As Boolean)
+            Me.ForceExit = forceExit : Me.ApplyChanges = applyChanges
+        End Sub
+        Public ReadOnly Property ForceExit As Boolean
+        Public Property ApplyChanges As Boolean
+    End Class
+    Public Delegate Sub BeforeExitEditModeEventHandler(sender As Object, e As BeforeExitEditModeEventArgs)
+
     Public MustInherit Class EmbeddableEditorBase
         Inherits Component
         Public Sub New()
@@ -846,6 +856,9 @@ Namespace Infragistics.Win
             End Get
         End Property
         Public Overridable Function ExitEditMode(forceExit As Boolean, applyChanges As Boolean) As Boolean
+            Dim e As New BeforeExitEditModeEventArgs(forceExit, applyChanges)
+            RaiseEvent BeforeExitEditMode(Me, e)
+            If e.Cancel AndAlso Not forceExit Then Return False
             IsInEditMode = False
             OnAfterExitEditMode()
             Return True
@@ -856,7 +869,7 @@ Namespace Infragistics.Win
         Public Event ValueChanged As EventHandler
         Public Event BeforeEnterEditMode As CancelEventHandler
         Public Event AfterEnterEditMode As EventHandler
-        Public Event BeforeExitEditMode As CancelEventHandler
+        Public Event BeforeExitEditMode As BeforeExitEditModeEventHandler
         Public Event AfterExitEditMode As EventHandler
         Public Event KeyDown As KeyEventHandler
         Public Event KeyPress As KeyPressEventHandler

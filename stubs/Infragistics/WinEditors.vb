@@ -291,6 +291,12 @@ Namespace Infragistics.Win.UltraWinEditors
                 MyBase.Value = d
             End Set
         End Property
+        ''' <summary>Opens the calendar drop down (Alt+Down on the focused picker).</summary>
+        Public Function DropDown() As Boolean
+            Focus()
+            SendKeys.Send("%{DOWN}")
+            Return True
+        End Function
         Public Property DateTime As Date
             Get
                 Return MyBase.Value

@@ -100,6 +100,15 @@ Namespace Infragistics.Win.Misc
         Public Shadows Property BorderStyle As UIElementBorderStyle
         Public Property ImageSize As Size
         Public Property UseMnemonic2 As Boolean
+        ''' <summary>The space around the text, as width (left and right) and height (top and bottom).</summary>
+        Public Shadows Property Padding As Size
+            Get
+                Return New Size(MyBase.Padding.Left, MyBase.Padding.Top)
+            End Get
+            Set(value As Size)
+                MyBase.Padding = New Padding(value.Width, value.Height, value.Width, value.Height)
+            End Set
+        End Property
         Private Sub ApplyAppearance()
             Dim a = TryCast(m_Appearance, Appearance)
             If a Is Nothing Then Return

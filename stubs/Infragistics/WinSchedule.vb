@@ -8,6 +8,30 @@ Imports Infragistics.Shared
 Namespace Infragistics.Win.UltraWinSchedule
 
 #Region "Enumerations"
+    ''' <summary>The days of the week, numbered as System.DayOfWeek.</summary>
+    Public Enum DayOfWeekEnum
+        Sunday
+        Monday
+        Tuesday
+        Wednesday
+        Thursday
+        Friday
+        Saturday
+    End Enum
+    Public Enum MonthEnum
+        January = 1
+        February
+        March
+        April
+        May
+        June
+        July
+        August
+        September
+        October
+        November
+        December
+    End Enum
     Public Enum ViewStyle
         [Default]
         Standard
@@ -153,6 +177,14 @@ Namespace Infragistics.Win.UltraWinSchedule
         End Sub
     End Class
 
+    ''' <summary>The appointments found in a span of time (read only).</summary>
+    Public Class AppointmentsSubsetCollection
+        Inherits System.Collections.ObjectModel.ReadOnlyCollection(Of Appointment)
+        Friend Sub New(items As IEnumerable(Of Appointment))
+            MyBase.New(items.ToList())
+        End Sub
+    End Class
+
     Public Class SelectedAppointmentsCollection
         Inherits System.Collections.ObjectModel.Collection(Of Appointment)
         Private ReadOnly m_Info As UltraCalendarInfo
@@ -230,7 +262,7 @@ Namespace Infragistics.Win.UltraWinSchedule
         Public ReadOnly Property [Date] As Date
         Public ReadOnly Property DayOfWeek As DayOfWeek
             Get
-                Return Me.Date.DayOfWeek
+                Return New DayOfWeek(CType(Me.Date.DayOfWeek, DayOfWeekEnum))
             End Get
         End Property
         Public ReadOnly Property DayNumber As Integer
@@ -244,7 +276,7 @@ Namespace Infragistics.Win.UltraWinSchedule
             End Get
         End Property
         ''' <summary>The appointments touching this day.</summary>
-        Public ReadOnly Property Appointments As List(Of Appointment)
+        Public ReadOnly Property Appointments As AppointmentsSubsetCollection
             Get
                 Return m_Info.GetAppointmentsInRange(Me.Date, Me.Date.AddDays(1))
             End Get
@@ -272,7 +304,7 @@ Namespace Infragistics.Win.UltraWinSchedule
         End Property
         Public ReadOnly Property IsWorkDay As Boolean
             Get
-                Return DayOfWeek <> DayOfWeek.Saturday AndAlso DayOfWeek <> DayOfWeek.Sunday
+                Return Me.Date.DayOfWeek <> System.DayOfWeek.Saturday AndAlso Me.Date.DayOfWeek <> System.DayOfWeek.Sunday
             End Get
         End Property
         Public Property Appearance As AppearanceBase = New Appearance()
@@ -291,6 +323,14 @@ Namespace Infragistics.Win.UltraWinSchedule
                 Return New Week(m_Info, m_Info.GetDateForFirstDayOfWeek(Me.Date))
             End Get
         End Property
+    End Class
+
+    ''' <summary>A day of the week, as a calendar object.</summary>
+    Public Class DayOfWeek
+        Friend Sub New(day As DayOfWeekEnum)
+            DayOfTheWeek = day
+        End Sub
+        Public ReadOnly Property DayOfTheWeek As DayOfWeekEnum
     End Class
 
     Public Class Month
@@ -483,6 +523,26 @@ Namespace Infragistics.Win.UltraWinSchedule
         Public Property DisplayErrorMessage As Boolean
     End Class
     Public Delegate Sub ErrorEventHandler(sender As Object, e As ErrorEventArgs)
+    Public Class AppointmentDataErrorEventArgs
+        Inherits ErrorEventArgs
+        Public Property ShowMessageBox As Boolean
+    End Class
+    Public Delegate Sub AppointmentDataErrorEventHandler(sender As Object, e As AppointmentDataErrorEventArgs)
+    Public Class OwnerDataErrorEventArgs
+        Inherits ErrorEventArgs
+        Public Property ShowMessageBox As Boolean
+    End Class
+    Public Delegate Sub OwnerDataErrorEventHandler(sender As Object, e As OwnerDataErrorEventArgs)
+    Public Class ProjectDataErrorEventArgs
+        Inherits ErrorEventArgs
+        Public Property ShowMessageBox As Boolean
+    End Class
+    Public Delegate Sub ProjectDataErrorHandler(sender As Object, e As ProjectDataErrorEventArgs)
+    Public Class TaskDataErrorEventArgs
+        Inherits ErrorEventArgs
+        Public Property ShowMessageBox As Boolean
+    End Class
+    Public Delegate Sub TaskDataErrorHandler(sender As Object, e As TaskDataErrorEventArgs)
 
     Public Class BeforeSelectedDateRangeChangeEventArgs
         Inherits CancelEventArgs
@@ -524,7 +584,7 @@ Namespace Infragistics.Win.UltraWinSchedule
         Public ReadOnly Property Holidays As New HolidaysCollection()
         Public ReadOnly Property Owners As New KeyedSubObjectsCollectionBase(Of Owner)
         Public Property MaxSelectedDays As Integer = 7
-        Public Property FirstDayOfWeek As DayOfWeek = Globalization.CultureInfo.CurrentCulture.DateTimeFormat.FirstDayOfWeek
+        Public Property FirstDayOfWeek As System.DayOfWeek = Globalization.CultureInfo.CurrentCulture.DateTimeFormat.FirstDayOfWeek
         Public Property AllowAllDayEvents As Boolean = True
         Public Property AllowRecurringAppointments As Boolean
         Public Property DataBindingsForAppointments As New DataBindings()
@@ -541,10 +601,10 @@ Namespace Infragistics.Win.UltraWinSchedule
         Public Event AfterSelectedDateRangeChange As EventHandler
         Public Event BeforeSelectedHolidaysChange As BeforeSelectedHolidaysEventHandler
         Public Event AfterActiveDayChanged As EventHandler
-        Public Event AppointmentDataError As ErrorEventHandler
-        Public Event OwnerDataError As ErrorEventHandler
-        Public Event ProjectDataError As ErrorEventHandler
-        Public Event TaskDataError As ErrorEventHandler
+        Public Event AppointmentDataError As AppointmentDataErrorEventHandler
+        Public Event OwnerDataError As OwnerDataErrorEventHandler
+        Public Event ProjectDataError As ProjectDataErrorHandler
+        Public Event TaskDataError As TaskDataErrorHandler
         Friend Event Changed As EventHandler
 
         Public Property ActiveDay As Day
@@ -572,9 +632,9 @@ Namespace Infragistics.Win.UltraWinSchedule
         End Function
 
         ''' <summary>The appointments that touch the span, by start time.</summary>
-        Public Function GetAppointmentsInRange(startDate As Date, endDate As Date) As List(Of Appointment)
+        Public Function GetAppointmentsInRange(startDate As Date, endDate As Date) As AppointmentsSubsetCollection
             If endDate <= startDate Then endDate = startDate.Date.AddDays(1)
-            Return Appointments.Where(Function(a) a.Overlaps(startDate, endDate)).OrderBy(Function(a) a.StartDateTime).ToList()
+            Return New AppointmentsSubsetCollection(Appointments.Where(Function(a) a.Overlaps(startDate, endDate)).OrderBy(Function(a) a.StartDateTime))
         End Function
 
         Public Function IsDaySelected([date] As Date) As Boolean
