@@ -137,6 +137,11 @@ Namespace Infragistics.Win.UltraWinTree
         [True]
         [False]
     End Enum
+    ''' <summary>The properties named in a PropChangeInfo of the tree.</summary>
+    Public Enum PropertyIds
+        Nodes
+        Text
+    End Enum
 #End Region
 
 #Region "Events"
@@ -1249,6 +1254,7 @@ Namespace Infragistics.Win.UltraWinTree
             If e.CancelEdit OrElse e.Label Is Nothing Then Return
             e.CancelEdit = True
             e.Node.Text = e.Label
+            RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs(New PropChangeInfo(Me, PropertyIds.Nodes, New PropChangeInfo(e.Node, PropertyIds.Text, Nothing))))
             RaiseEvent AfterLabelEdit(Me, New NodeEventArgs(TryCast(e.Node, UltraTreeNode)))
         End Sub
 
