@@ -20,6 +20,7 @@ Namespace Properties
     ''' save/cancel, cloning and XML round-trips all work over the same member list.
     ''' </summary>
     <Serializable()> _
+    <ObjectRead.Xml.ObjectXmlReader(GetType(ComponentXmlReader)), ObjectWrite.Xml.ObjectXmlWriter(GetType(ComponentXmlWriter))>
     Public Class Component
         Inherits SerializableObject
         Implements IObjectPropertyContainer
@@ -27,7 +28,7 @@ Namespace Properties
         Implements ICloneable
         Implements IBatchUpdatable
         Implements IPropertyValidationHandler
-        Implements IOwnedObject
+        Implements IOwnedObject, Braretix.Shared.ObjectRead.IReadableObject, Braretix.Shared.ObjectWrite.IWritableObject
 
         ''' <summary>
         ''' The object owning this component; Nothing unless a derived class knows it.

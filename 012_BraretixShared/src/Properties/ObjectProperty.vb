@@ -5,9 +5,10 @@ Imports System.Text
 Imports System.Xml
 
 Namespace Properties
+  <ObjectRead.Xml.ObjectXmlReader(GetType(ObjectPropertyXmlReader)), ObjectWrite.Xml.ObjectXmlWriter(GetType(ObjectPropertyXmlWriter))>
   Public MustInherit Class ObjectProperty
     Inherits ObjectMember
-    Implements IObjectPropertyContainer
+    Implements IObjectPropertyContainer, Braretix.Shared.ObjectRead.IReadableObject, Braretix.Shared.ObjectWrite.IWritableObject
 
 #Region " Private Fields "
 
