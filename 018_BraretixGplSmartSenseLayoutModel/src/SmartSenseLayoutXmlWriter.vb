@@ -35,6 +35,17 @@ Public Class SmartSenseLayoutXmlReader
         End Get
     End Property
 
+    ''' <summary>
+    ''' Parameters are read from the layout node itself, where SmartSenseLayoutXmlWriter writes them.
+    ''' </summary>
+    Protected Overrides Sub ReadPropertyFromXmlNode(prop As ObjectProperty, node As System.Xml.XmlNode)
+        If prop Is Me.ObjectToRead.Parameters AndAlso Me.ObjectToRead.Parameters.Value IsNot Nothing Then
+            ObjectXmlHelper.ReadFromXmlNode(Me.ObjectToRead.Parameters.Value, node, False, Me.ReaderResolver)
+        Else
+            MyBase.ReadPropertyFromXmlNode(prop, node)
+        End If
+    End Sub
+
     Public Overrides Function CanRead(objectType As System.Type) As Boolean
         Return GetType(SmartSenseLayout).IsAssignableFrom(objectType)
     End Function
