@@ -23,7 +23,7 @@ Namespace Properties
         ''' Creates a new instance of the attribute.
         ''' </summary>
         ''' <param name="groupProperties">Indicates if properties should be grouped</param>
-        Public Sub New(ByVal groupProperties As Boolean)
+        Public Sub New(Optional ByVal groupProperties As Boolean = True)
             Me.m_GroupProperties = groupProperties
         End Sub
 

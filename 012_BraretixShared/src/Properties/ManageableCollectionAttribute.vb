@@ -74,6 +74,7 @@ Namespace Properties
         End Property
 
         Public Property ElementsName() As String
+        Public Property MaxCount() As Integer
         ''' <summary>
         ''' Creates a new instance of the attribute.
         ''' </summary>

@@ -22,7 +22,7 @@ Namespace Properties
         ''' Creates a new instance of the attribute.
         ''' </summary>
         ''' <param name="mergeInParent">Indicates if the property must be merged into the parent object.</param>
-        Public Sub New(ByVal mergeInParent As Boolean)
+        Public Sub New(Optional ByVal mergeInParent As Boolean = True)
             Me.m_MergeInParent = mergeInParent
         End Sub
 

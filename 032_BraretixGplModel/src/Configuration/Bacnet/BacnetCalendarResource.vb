@@ -353,7 +353,7 @@ Namespace Configuration.Bacnet
         ''' InvalidConfigurationException from here, so code that changes the XML,
         ''' ConfigureFromScheduleInfo included, can throw.
         ''' </summary>
-        Protected Overrides Sub OnPropertyChanged(e As System.ComponentModel.PropertyChangedEventArgs)
+        Protected Overrides Sub OnPropertyChanged(e As PropertyChangedEventArgs)
             MyBase.OnPropertyChanged(e)
 
             If e.PropertyName.Equals(Me.XmlConfiguration.Name) Then

@@ -9,7 +9,7 @@ Namespace Configuration.Bacnet
     ''' it by Association relations and created on first access. Its Description text ("Smart
     ''' Button") is the prefix of every default object name.
     ''' </summary>
-    <Serializable, ComponentModel.Description("Smart Button")>
+    <Serializable, System.ComponentModel.Description("Smart Button")>
     <DefaultResourceMode(ResourceMode.MultipleIndexes Or ResourceMode.MultipleResources Or ResourceMode.SharingAllowed Or ResourceMode.InactiveAllowed),
      ResourceConfigurationInfo("SmartButton")>
     Public Class BacnetSmartButtonResource
