@@ -25,7 +25,7 @@ Namespace Configuration.NeuronChip
         ''' ValueChanged is raised before the PropertyChanged notification for Value, so its
         ''' handlers run first.
         ''' </summary>
-        Public Sub NotifyValueChanged()
+        Public Sub NotifyValueChanged() Implements IValueHolder.NotifyValueChanged
             OnValueChanged(EventArgs.Empty)
             OnPropertyChanged(New PropertyChangedEventArgs(Me, "Value"))
         End Sub

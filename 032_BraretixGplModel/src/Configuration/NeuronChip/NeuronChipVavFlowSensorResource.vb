@@ -398,7 +398,7 @@ Namespace Configuration.NeuronChip
         ''' The flow unit is read from file 16 first. The send times come next, then optionally
         ''' nominal airflow and k-factor, then the VVT mode. Everything is saved once at the end.
         ''' </summary>
-        Public Sub ReadConfigurationFromDevice(platform As Platform, readVAVUniqueParameters As Boolean)
+        Public Overloads Sub ReadConfigurationFromDevice(platform As Platform, readVAVUniqueParameters As Boolean)
             LogManager.GetLogger("PlatformTraceSource").Info(My.Resources.Model_Strings.NeuronChipVavFlowSensorResource_ReadConfigurationFromDevice_ReadingConfig)
             Try
 

@@ -140,7 +140,7 @@ Namespace Configuration.Bacnet.ViewModel
     End Sub
 
 
-    Protected Overridable Sub OnModelResourcePropertyChanged(sender As Object, e As System.ComponentModel.PropertyChangedEventArgs)
+    Protected Overridable Sub OnModelResourcePropertyChanged(sender As Object, e As PropertyChangedEventArgs)
       'Synchronized the Name component to ObjectName viewmodel property
       If Not m_Manual AndAlso e.PropertyName = NameOf(BacnetResource.Name) AndAlso Not Equals(e.NewValue, e.OldValue) AndAlso Me.ModelResource.ResourceRenumberStatus <> ResourceRenumberStatus.IntermediateStep Then
 
