@@ -110,7 +110,7 @@ Namespace Configuration.ShortStack.ViewModel
 #Region "About Screen"
 
         <Category(ShortStackLcdScreenResourceViewModel.AboutScreenCategory)>
-        <DefaultValue(LcdScreenAboutPageDisplayStyle.TextAndImage)>
+        <DefaultValue(LcdScreenAboutPageDisplayStyle.ImageAndText)>
         <DisplayName("Screen style")>
         Public ReadOnly Property AboutScreenStyle As GenericProperty(Of LcdScreenAboutPageDisplayStyle)
             Get
