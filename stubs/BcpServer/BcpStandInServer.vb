@@ -2,7 +2,8 @@
 ' frames the client writes (24-byte header: sequence number, total length, request flag; then the payload:
 ' service class, service, members encoded by 028's BcpEncoder) for the Database services the client opens a
 ' session with: session settings, challenge and digest authentication, server and user info, network tree,
-' node info, station file list, read, write and delete. Field bus (BACnet) services are answered ServiceNotImplemented.
+' node info, station file list, read, write and delete; and the BACnet ReadProperty field bus service. Other
+' field bus services are answered ServiceNotImplemented.
 Imports System.Net
 Imports System.Net.Sockets
 Imports System.Security.Cryptography
@@ -11,12 +12,16 @@ Imports System.Xml.Linq
 Imports Braretix.Network.Data.BcpProtocol.v3
 Imports Braretix.Network.Data.BcpProtocol.v3.Database
 Imports Braretix.Network.Data.BcpProtocol.v3.Encoding
+Imports Braretix.Network.Data.Bacnet
+Imports Braretix.Network.Data.Bacnet.BcpProtocol.FieldBus
+Imports Braretix.Network.Data.BcpProtocol.v3.FieldBus
 Imports Braretix.Shared.Tools
 
 Public Class BcpStandInServer
 
     Private Const HeaderSize As Integer = 24
     Private Const ProtocolVersion As String = "3.7"
+    Private Const ReadPropertyService As Integer = 12
 
     Private ReadOnly m_Station As BcpStation
     Private ReadOnly m_Listener As TcpListener
@@ -97,6 +102,12 @@ Public Class BcpStandInServer
         Dim members(payload.Length - 9) As Byte
         Array.Copy(payload, 8, members, 0, members.Length)
 
+        If serviceClass = BcpServiceClass.FieldBus AndAlso session.UserName IsNot Nothing AndAlso BinaryConverter.ToInt32(payload, 12, Endianness.BigEndian) = ReadPropertyService Then
+            Dim fieldBusMembers(payload.Length - 17) As Byte
+            Array.Copy(payload, 16, fieldBusMembers, 0, fieldBusMembers.Length)
+            Return AnswerReadProperty(Decode(Of ReadPropertyRequest)(fieldBusMembers))
+        End If
+
         Dim response As Object
         If serviceClass <> BcpServiceClass.Database Then
             response = New DatabaseErrorResponse With {.ResponseCode = DatabaseResponseCode.ServiceNotImplemented}
@@ -109,6 +120,47 @@ Public Class BcpStandInServer
         BinaryConverter.PutBytes(CInt(BcpServiceClass.Database), result, 0, Endianness.BigEndian)
         BinaryConverter.PutBytes(service, result, 4, Endianness.BigEndian)
         Array.Copy(encoded, 0, result, 8, encoded.Length)
+        Return result
+    End Function
+
+    ''' <summary>
+    ''' ReadProperty: the value the station file holds for the device (bnet, mac), object and property,
+    ''' as ASN.1 bytes; a missing device, object or property is answered with a BACnet error.
+    ''' </summary>
+    Private Function AnswerReadProperty(request As ReadPropertyRequest) As Byte()
+        Dim mac As String = BitConverter.ToString(If(request.MacAddress, New Byte() {})).Replace("-", "")
+        Dim device As XElement = m_Station.Tree.Descendants("Dev").FirstOrDefault(Function(x) CStr(x.Attribute("bnet")) = CStr(request.NetworkNumber) AndAlso String.Equals(CStr(x.Attribute("mac")), mac, StringComparison.OrdinalIgnoreCase))
+        Dim objectProperties As IEnumerable(Of XElement) = If(device Is Nothing, Enumerable.Empty(Of XElement)(), device.Elements("Prop").Where(Function(x) CInt(x.Attribute("object")) = CInt(request.ObjectType) AndAlso CInt(x.Attribute("instance")) = request.ObjectInstance))
+        Dim value As XElement = objectProperties.FirstOrDefault(Function(x) CInt(x.Attribute("id")) = CInt(request.PropertyIdentifier) AndAlso If(CType(x.Attribute("index"), Integer?), -1) = request.PropertyArrayIndex)
+
+        Dim pdu As PduType
+        Dim response As Object
+        If value Is Nothing Then
+            pdu = PduType.Error
+            response = New FieldBusErrorResponse With {
+                .NetworkNumber = request.NetworkNumber, .MacAddress = request.MacAddress,
+                .ErrorClass = If(device Is Nothing, ErrorClass.Device, If(objectProperties.Any(), ErrorClass.Property, ErrorClass.Object)),
+                .ErrorCode = If(device Is Nothing, ErrorCode.UnknownDevice, If(objectProperties.Any(), ErrorCode.UnknownProperty, ErrorCode.UnknownObject))}
+        Else
+            Dim hex As String = CStr(value.Attribute("value"))
+            Dim bytes(hex.Length \ 2 - 1) As Byte
+            For i As Integer = 0 To bytes.Length - 1
+                bytes(i) = Convert.ToByte(hex.Substring(i * 2, 2), 16)
+            Next
+            pdu = PduType.ComplexAck
+            response = New ReadPropertySuccessResponse With {
+                .NetworkNumber = request.NetworkNumber, .MacAddress = request.MacAddress,
+                .ObjectType = request.ObjectType, .ObjectInstance = request.ObjectInstance,
+                .PropertyIdentifier = CInt(request.PropertyIdentifier), .PropertyArrayIndex = request.PropertyArrayIndex,
+                .PropertyValue = bytes}
+        End If
+
+        Dim encoded As Byte() = New ResponseEncoder().EncodeObject(response)
+        Dim result(encoded.Length + 15) As Byte
+        BinaryConverter.PutBytes(CInt(BcpServiceClass.FieldBus), result, 0, Endianness.BigEndian)
+        BinaryConverter.PutBytes(CInt(pdu), result, 8, Endianness.BigEndian)
+        BinaryConverter.PutBytes(ReadPropertyService, result, 12, Endianness.BigEndian)
+        Array.Copy(encoded, 0, result, 16, encoded.Length)
         Return result
     End Function
 
