@@ -2,7 +2,7 @@
 ' frames the client writes (24-byte header: sequence number, total length, request flag; then the payload:
 ' service class, service, members encoded by 028's BcpEncoder) for the Database services the client opens a
 ' session with: session settings, challenge and digest authentication, server and user info, network tree,
-' node info, station file list, read, write and delete; and the BACnet ReadProperty field bus service. Other
+' node info, station file list, read, write and delete; and the BACnet ReadProperty and WriteProperty field bus services. Other
 ' field bus services are answered ServiceNotImplemented.
 Imports System.Net
 Imports System.Net.Sockets
@@ -22,6 +22,7 @@ Public Class BcpStandInServer
     Private Const HeaderSize As Integer = 24
     Private Const ProtocolVersion As String = "3.7"
     Private Const ReadPropertyService As Integer = 12
+    Private Const WritePropertyService As Integer = 15
 
     Private ReadOnly m_Station As BcpStation
     Private ReadOnly m_Listener As TcpListener
@@ -102,10 +103,12 @@ Public Class BcpStandInServer
         Dim members(payload.Length - 9) As Byte
         Array.Copy(payload, 8, members, 0, members.Length)
 
-        If serviceClass = BcpServiceClass.FieldBus AndAlso session.UserName IsNot Nothing AndAlso BinaryConverter.ToInt32(payload, 12, Endianness.BigEndian) = ReadPropertyService Then
+        If serviceClass = BcpServiceClass.FieldBus AndAlso session.UserName IsNot Nothing Then
+            Dim fieldBusService As Integer = BinaryConverter.ToInt32(payload, 12, Endianness.BigEndian)
             Dim fieldBusMembers(payload.Length - 17) As Byte
             Array.Copy(payload, 16, fieldBusMembers, 0, fieldBusMembers.Length)
-            Return AnswerReadProperty(Decode(Of ReadPropertyRequest)(fieldBusMembers))
+            If fieldBusService = ReadPropertyService Then Return AnswerReadProperty(Decode(Of ReadPropertyRequest)(fieldBusMembers))
+            If fieldBusService = WritePropertyService AndAlso Users(session).CanWrite Then Return AnswerWriteProperty(Decode(Of WritePropertyRequest)(fieldBusMembers))
         End If
 
         Dim response As Object
@@ -128,8 +131,7 @@ Public Class BcpStandInServer
     ''' as ASN.1 bytes; a missing device, object or property is answered with a BACnet error.
     ''' </summary>
     Private Function AnswerReadProperty(request As ReadPropertyRequest) As Byte()
-        Dim mac As String = BitConverter.ToString(If(request.MacAddress, New Byte() {})).Replace("-", "")
-        Dim device As XElement = m_Station.Tree.Descendants("Dev").FirstOrDefault(Function(x) CStr(x.Attribute("bnet")) = CStr(request.NetworkNumber) AndAlso String.Equals(CStr(x.Attribute("mac")), mac, StringComparison.OrdinalIgnoreCase))
+        Dim device As XElement = FindDevice(request.NetworkNumber, request.MacAddress)
         Dim objectProperties As IEnumerable(Of XElement) = If(device Is Nothing, Enumerable.Empty(Of XElement)(), device.Elements("Prop").Where(Function(x) CInt(x.Attribute("object")) = CInt(request.ObjectType) AndAlso CInt(x.Attribute("instance")) = request.ObjectInstance))
         Dim value As XElement = objectProperties.FirstOrDefault(Function(x) CInt(x.Attribute("id")) = CInt(request.PropertyIdentifier) AndAlso If(CType(x.Attribute("index"), Integer?), -1) = request.PropertyArrayIndex)
 
@@ -155,11 +157,50 @@ Public Class BcpStandInServer
                 .PropertyValue = bytes}
         End If
 
+        Return FieldBusAnswer(pdu, ReadPropertyService, response)
+    End Function
+
+    ''' <summary>
+    ''' WriteProperty: keeps the written ASN.1 bytes as the property's value (a new Prop on an object the device
+    ''' has); a missing device or object is answered with a BACnet error.
+    ''' </summary>
+    Private Function AnswerWriteProperty(request As WritePropertyRequest) As Byte()
+        Dim device As XElement = FindDevice(request.NetworkNumber, request.MacAddress)
+        Dim objectProperties As List(Of XElement) = If(device Is Nothing, New List(Of XElement), device.Elements("Prop").Where(Function(x) CInt(x.Attribute("object")) = CInt(request.ObjectType) AndAlso CInt(x.Attribute("instance")) = request.ObjectInstance).ToList())
+        If objectProperties.Count = 0 Then
+            Return FieldBusAnswer(PduType.Error, WritePropertyService, New FieldBusErrorResponse With {
+                .NetworkNumber = request.NetworkNumber, .MacAddress = request.MacAddress,
+                .ErrorClass = If(device Is Nothing, ErrorClass.Device, ErrorClass.Object),
+                .ErrorCode = If(device Is Nothing, ErrorCode.UnknownDevice, ErrorCode.UnknownObject)})
+        End If
+
+        ' Read with the plain decoder, the ASN.1-encoded value stays the bytes the client wrote.
+        Dim hex As String = BitConverter.ToString(CType(request.PropertyValue, Byte())).Replace("-", "")
+        SyncLock m_Station
+            Dim value As XElement = objectProperties.FirstOrDefault(Function(x) CInt(x.Attribute("id")) = CInt(request.PropertyIdentifier) AndAlso If(CType(x.Attribute("index"), Integer?), -1) = request.PropertyArrayIndex)
+            If value Is Nothing Then
+                value = New XElement("Prop", New XAttribute("object", CInt(request.ObjectType)), New XAttribute("instance", request.ObjectInstance), New XAttribute("id", CInt(request.PropertyIdentifier)))
+                If request.PropertyArrayIndex <> -1 Then value.Add(New XAttribute("index", request.PropertyArrayIndex))
+                device.Add(value)
+            End If
+            value.SetAttributeValue("value", hex)
+        End SyncLock
+        Return FieldBusAnswer(PduType.SimpleAck, WritePropertyService, New FieldBusSuccessResponse With {.NetworkNumber = request.NetworkNumber, .MacAddress = request.MacAddress})
+    End Function
+
+    ''' <summary>The station device a field bus request addresses: its BACnet network number and MAC address.</summary>
+    Private Function FindDevice(networkNumber As Integer, macAddress As Byte()) As XElement
+        Dim mac As String = BitConverter.ToString(If(macAddress, New Byte() {})).Replace("-", "")
+        Return m_Station.Tree.Descendants("Dev").FirstOrDefault(Function(x) CStr(x.Attribute("bnet")) = CStr(networkNumber) AndAlso String.Equals(CStr(x.Attribute("mac")), mac, StringComparison.OrdinalIgnoreCase))
+    End Function
+
+    ''' <summary>Payload of a field bus response: service class, 0, PDU type, service, then the encoded object.</summary>
+    Private Shared Function FieldBusAnswer(pdu As PduType, service As Integer, response As Object) As Byte()
         Dim encoded As Byte() = New ResponseEncoder().EncodeObject(response)
         Dim result(encoded.Length + 15) As Byte
         BinaryConverter.PutBytes(CInt(BcpServiceClass.FieldBus), result, 0, Endianness.BigEndian)
         BinaryConverter.PutBytes(CInt(pdu), result, 8, Endianness.BigEndian)
-        BinaryConverter.PutBytes(ReadPropertyService, result, 12, Endianness.BigEndian)
+        BinaryConverter.PutBytes(service, result, 12, Endianness.BigEndian)
         Array.Copy(encoded, 0, result, 16, encoded.Length)
         Return result
     End Function
