@@ -2,8 +2,9 @@
 ' frames the client writes (24-byte header: sequence number, total length, request flag; then the payload:
 ' service class, service, members encoded by 028's BcpEncoder) for the Database services the client opens a
 ' session with: session settings, challenge and digest authentication, server and user info, network tree,
-' node info, station file list, read, write and delete; and the BACnet ReadProperty and WriteProperty field bus services. Other
-' field bus services are answered ServiceNotImplemented.
+' node info, station file list, read, write and delete; and the BACnet field bus services ReadProperty, WriteProperty,
+' ReadPropertyMultiple, AtomicReadFile and AtomicWriteFile (stream access) on the station's devices. Other field bus
+' services are answered ServiceNotImplemented.
 Imports System.Net
 Imports System.Net.Sockets
 Imports System.Security.Cryptography
@@ -23,6 +24,9 @@ Public Class BcpStandInServer
     Private Const ProtocolVersion As String = "3.7"
     Private Const ReadPropertyService As Integer = 12
     Private Const WritePropertyService As Integer = 15
+    Private Const ReadPropertyMultipleService As Integer = 14
+    Private Const AtomicReadFileService As Integer = 6
+    Private Const AtomicWriteFileService As Integer = 7
 
     Private ReadOnly m_Station As BcpStation
     Private ReadOnly m_Listener As TcpListener
@@ -109,6 +113,9 @@ Public Class BcpStandInServer
             Array.Copy(payload, 16, fieldBusMembers, 0, fieldBusMembers.Length)
             If fieldBusService = ReadPropertyService Then Return AnswerReadProperty(Decode(Of ReadPropertyRequest)(fieldBusMembers))
             If fieldBusService = WritePropertyService AndAlso Users(session).CanWrite Then Return AnswerWriteProperty(Decode(Of WritePropertyRequest)(fieldBusMembers))
+            If fieldBusService = ReadPropertyMultipleService Then Return AnswerReadPropertyMultiple(Decode(Of ReadPropertyMultipleRequest)(fieldBusMembers))
+            If fieldBusService = AtomicReadFileService Then Return AnswerAtomicReadFile(Decode(Of AtomicReadFileRequest)(fieldBusMembers))
+            If fieldBusService = AtomicWriteFileService AndAlso Users(session).CanWrite Then Return AnswerAtomicWriteFile(Decode(Of AtomicWriteFileRequest)(fieldBusMembers))
         End If
 
         Dim response As Object
@@ -132,32 +139,111 @@ Public Class BcpStandInServer
     ''' </summary>
     Private Function AnswerReadProperty(request As ReadPropertyRequest) As Byte()
         Dim device As XElement = FindDevice(request.NetworkNumber, request.MacAddress)
-        Dim objectProperties As IEnumerable(Of XElement) = If(device Is Nothing, Enumerable.Empty(Of XElement)(), device.Elements("Prop").Where(Function(x) CInt(x.Attribute("object")) = CInt(request.ObjectType) AndAlso CInt(x.Attribute("instance")) = request.ObjectInstance))
-        Dim value As XElement = objectProperties.FirstOrDefault(Function(x) CInt(x.Attribute("id")) = CInt(request.PropertyIdentifier) AndAlso If(CType(x.Attribute("index"), Integer?), -1) = request.PropertyArrayIndex)
+        Dim errorClass As ErrorClass = ErrorClass.Device
+        Dim errorCode As ErrorCode = ErrorCode.UnknownDevice
+        Dim bytes As Byte() = If(device Is Nothing, Nothing, FindValue(device, CInt(request.ObjectType), request.ObjectInstance, CInt(request.PropertyIdentifier), request.PropertyArrayIndex, errorClass, errorCode))
 
-        Dim pdu As PduType
-        Dim response As Object
-        If value Is Nothing Then
-            pdu = PduType.Error
-            response = New FieldBusErrorResponse With {
-                .NetworkNumber = request.NetworkNumber, .MacAddress = request.MacAddress,
-                .ErrorClass = If(device Is Nothing, ErrorClass.Device, If(objectProperties.Any(), ErrorClass.Property, ErrorClass.Object)),
-                .ErrorCode = If(device Is Nothing, ErrorCode.UnknownDevice, If(objectProperties.Any(), ErrorCode.UnknownProperty, ErrorCode.UnknownObject))}
-        Else
-            Dim hex As String = CStr(value.Attribute("value"))
-            Dim bytes(hex.Length \ 2 - 1) As Byte
-            For i As Integer = 0 To bytes.Length - 1
-                bytes(i) = Convert.ToByte(hex.Substring(i * 2, 2), 16)
-            Next
-            pdu = PduType.ComplexAck
-            response = New ReadPropertySuccessResponse With {
-                .NetworkNumber = request.NetworkNumber, .MacAddress = request.MacAddress,
-                .ObjectType = request.ObjectType, .ObjectInstance = request.ObjectInstance,
-                .PropertyIdentifier = CInt(request.PropertyIdentifier), .PropertyArrayIndex = request.PropertyArrayIndex,
-                .PropertyValue = bytes}
+        If bytes Is Nothing Then
+            Return FieldBusAnswer(PduType.Error, ReadPropertyService, New FieldBusErrorResponse With {
+                .NetworkNumber = request.NetworkNumber, .MacAddress = request.MacAddress, .ErrorClass = errorClass, .ErrorCode = errorCode})
+        End If
+        Return FieldBusAnswer(PduType.ComplexAck, ReadPropertyService, New ReadPropertySuccessResponse With {
+            .NetworkNumber = request.NetworkNumber, .MacAddress = request.MacAddress,
+            .ObjectType = request.ObjectType, .ObjectInstance = request.ObjectInstance,
+            .PropertyIdentifier = CInt(request.PropertyIdentifier), .PropertyArrayIndex = request.PropertyArrayIndex,
+            .PropertyValue = bytes})
+    End Function
+
+    ''' <summary>
+    ''' The ASN.1 bytes the station file holds for a property of a device's object (array index -1: the whole
+    ''' property), or Nothing with the BACnet error for a missing object or property.
+    ''' </summary>
+    Private Function FindValue(device As XElement, objectType As Integer, instance As Integer, propertyId As Integer, index As Integer, ByRef errorClass As ErrorClass, ByRef errorCode As ErrorCode) As Byte()
+        Dim value As XElement
+        Dim objectProperties As List(Of XElement)
+        SyncLock m_Station
+            objectProperties = device.Elements("Prop").Where(Function(x) CInt(x.Attribute("object")) = objectType AndAlso CInt(x.Attribute("instance")) = instance).ToList()
+            value = objectProperties.FirstOrDefault(Function(x) CInt(x.Attribute("id")) = propertyId AndAlso If(CType(x.Attribute("index"), Integer?), -1) = index)
+            If value IsNot Nothing Then Return FromHex(CStr(value.Attribute("value")))
+        End SyncLock
+        errorClass = If(objectProperties.Any(), ErrorClass.Property, ErrorClass.Object)
+        errorCode = If(objectProperties.Any(), ErrorCode.UnknownProperty, ErrorCode.UnknownObject)
+        Return Nothing
+    End Function
+
+    Private Shared Function FromHex(hex As String) As Byte()
+        Dim bytes(hex.Length \ 2 - 1) As Byte
+        For i As Integer = 0 To bytes.Length - 1
+            bytes(i) = Convert.ToByte(hex.Substring(i * 2, 2), 16)
+        Next
+        Return bytes
+    End Function
+
+    ''' <summary>
+    ''' ReadPropertyMultiple: for each object asked, each property's value from the station file, or its BACnet
+    ''' error, as the ReadPropertyMultiple-ACK's ASN.1 bytes ([0] object, [1] { [2] property, [3] index,
+    ''' [4] { value } or [5] { error class, error code } } per object); a missing device is a BACnet error.
+    ''' </summary>
+    Private Function AnswerReadPropertyMultiple(request As ReadPropertyMultipleRequest) As Byte()
+        Dim device As XElement = FindDevice(request.NetworkNumber, request.MacAddress)
+        If device Is Nothing Then
+            Return FieldBusAnswer(PduType.Error, ReadPropertyMultipleService, New FieldBusErrorResponse With {
+                .NetworkNumber = request.NetworkNumber, .MacAddress = request.MacAddress, .ErrorClass = ErrorClass.Device, .ErrorCode = ErrorCode.UnknownDevice})
         End If
 
-        Return FieldBusAnswer(pdu, ReadPropertyService, response)
+        Using result As New IO.MemoryStream()
+            For Each specification As ReadAccessSpecification In request.ReadSpecification.ListOfReadAccessSpecifications
+                Dim identifier As ObjectIdentifier = specification.ObjectIdentifier
+                WriteTag(result, 0, Unsigned((CUInt(identifier.ObjectType) << 22) Or CUInt(identifier.InstanceId), 4))
+                result.WriteByte(&H1E)
+                For Each reference As PropertyReference In specification.ListOfPropertyReferences
+                    Dim errorClass As ErrorClass
+                    Dim errorCode As ErrorCode
+                    Dim value As Byte() = FindValue(device, CInt(identifier.ObjectType), CInt(identifier.InstanceId), CInt(reference.PropertyIdentifier), reference.PropertyArrayIndex, errorClass, errorCode)
+                    WriteTag(result, 2, Unsigned(CUInt(reference.PropertyIdentifier), 1))
+                    If reference.PropertyArrayIndex >= 0 Then WriteTag(result, 3, Unsigned(CUInt(reference.PropertyArrayIndex), 1))
+                    If value IsNot Nothing Then
+                        result.WriteByte(&H4E)
+                        result.Write(value, 0, value.Length)
+                        result.WriteByte(&H4F)
+                    Else
+                        ' Error class and code are application-tagged enumerations (tag 9).
+                        result.WriteByte(&H5E)
+                        For Each code As Byte() In {Unsigned(CUInt(errorClass), 1), Unsigned(CUInt(errorCode), 1)}
+                            result.WriteByte(CByte(&H90 Or code.Length))
+                            result.Write(code, 0, code.Length)
+                        Next
+                        result.WriteByte(&H5F)
+                    End If
+                Next
+                result.WriteByte(&H1F)
+            Next
+            Return FieldBusAnswer(PduType.ComplexAck, ReadPropertyMultipleService, New ReadPropertyMultipleAck With {
+                .NetworkNumber = request.NetworkNumber, .MacAddress = request.MacAddress, .ReadResult = result.ToArray()})
+        End Using
+    End Function
+
+    ''' <summary>008's ReadPropertyMultipleSuccessResponse as it travels: its result is the ASN.1 bytes written above.</summary>
+    Private Class ReadPropertyMultipleAck
+        <BcpMember(0)> Public NetworkNumber As Integer
+        <BcpMember(1)> Public MacAddress As Byte()
+        <BcpMember(2)> Public ReadResult As Byte()
+    End Class
+
+    ''' <summary>A context tag (number below 15) with up to 4 bytes of data.</summary>
+    Private Shared Sub WriteTag(stream As IO.Stream, tagNumber As Integer, data As Byte())
+        stream.WriteByte(CByte((tagNumber << 4) Or &H8 Or data.Length))
+        stream.Write(data, 0, data.Length)
+    End Sub
+
+    ''' <summary>An unsigned value, big-endian, in as few bytes as it takes but at least minimumLength.</summary>
+    Private Shared Function Unsigned(value As UInteger, minimumLength As Integer) As Byte()
+        Dim bytes As Byte() = BitConverter.GetBytes(value).Reverse().ToArray()
+        Dim skip As Integer = 0
+        While skip < 4 - minimumLength AndAlso bytes(skip) = 0
+            skip += 1
+        End While
+        Return bytes.Skip(skip).ToArray()
     End Function
 
     ''' <summary>
@@ -188,6 +274,66 @@ Public Class BcpStandInServer
         Return FieldBusAnswer(PduType.SimpleAck, WritePropertyService, New FieldBusSuccessResponse With {.NetworkNumber = request.NetworkNumber, .MacAddress = request.MacAddress})
     End Function
 
+    ''' <summary>
+    ''' AtomicReadFile, stream access: up to Count bytes from StartPosition of the device's File object
+    ''' (a DeviceFile element of the station file); end of file when they reach its end.
+    ''' </summary>
+    Private Function AnswerAtomicReadFile(request As AtomicReadFileRequest) As Byte()
+        Dim file As XElement = Nothing
+        Dim data As Byte() = Nothing
+        Dim failure As Byte() = FindDeviceFile(request.NetworkNumber, request.MacAddress, request.FileInstance, request.StreamAccess, request.StartPosition, AtomicReadFileService, file, data)
+        If failure IsNot Nothing Then Return failure
+
+        Dim count As Integer = Math.Max(0, Math.Min(request.Count, data.Length - request.StartPosition))
+        Return FieldBusAnswer(PduType.ComplexAck, AtomicReadFileService, New AtomicReadFileSuccessResponse With {
+            .NetworkNumber = request.NetworkNumber, .MacAddress = request.MacAddress,
+            .EndOfFile = request.StartPosition + count >= data.Length, .StreamAccess = True,
+            .StartPosition = request.StartPosition, .FileData = data.Skip(request.StartPosition).Take(count).ToArray(), .Count = count})
+    End Function
+
+    ''' <summary>
+    ''' AtomicWriteFile, stream access: writes the data over the device's File object from StartPosition
+    ''' (-1: its end), growing it as needed.
+    ''' </summary>
+    Private Function AnswerAtomicWriteFile(request As AtomicWriteFileRequest) As Byte()
+        Dim file As XElement = Nothing
+        Dim data As Byte() = Nothing
+        Dim failure As Byte() = FindDeviceFile(request.NetworkNumber, request.MacAddress, request.FileInstance, request.StreamAccess, request.StartPosition, AtomicWriteFileService, file, data)
+        If failure IsNot Nothing Then Return failure
+
+        Dim written As Byte() = If(request.FileData, New Byte() {})
+        Dim start As Integer = If(request.StartPosition = -1, data.Length, request.StartPosition)
+        Dim content(Math.Max(data.Length, start + written.Length) - 1) As Byte
+        Array.Copy(data, content, data.Length)
+        Array.Copy(written, 0, content, start, written.Length)
+        SyncLock m_Station
+            file.SetAttributeValue("value", BitConverter.ToString(content).Replace("-", ""))
+        End SyncLock
+        Return FieldBusAnswer(PduType.ComplexAck, AtomicWriteFileService, New AtomicWriteFileSuccessResponse With {
+            .NetworkNumber = request.NetworkNumber, .MacAddress = request.MacAddress, .StartPosition = start})
+    End Function
+
+    ''' <summary>
+    ''' The DeviceFile element of a device's File object and its content, or the BACnet error answering the
+    ''' request: unknown device or object, record access, a start position past the end.
+    ''' </summary>
+    Private Function FindDeviceFile(networkNumber As Integer, macAddress As Byte(), instance As Integer, streamAccess As Boolean, startPosition As Integer, service As Integer, ByRef file As XElement, ByRef data As Byte()) As Byte()
+        Dim device As XElement = FindDevice(networkNumber, macAddress)
+        Dim errorClass As ErrorClass = ErrorClass.Device
+        Dim errorCode As ErrorCode = ErrorCode.UnknownDevice
+        If device IsNot Nothing Then
+            SyncLock m_Station
+                file = device.Elements("DeviceFile").FirstOrDefault(Function(x) CInt(x.Attribute("instance")) = instance)
+                If file IsNot Nothing Then data = FromHex(CStr(file.Attribute("value")))
+            End SyncLock
+            errorClass = If(file Is Nothing, ErrorClass.Object, ErrorClass.Services)
+            errorCode = If(file Is Nothing, ErrorCode.UnknownObject, If(Not streamAccess, ErrorCode.InvalidFileAccessMethod, ErrorCode.InvalidFileStartPosition))
+            If file IsNot Nothing AndAlso streamAccess AndAlso startPosition >= -1 AndAlso startPosition <= data.Length Then Return Nothing
+        End If
+        Return FieldBusAnswer(PduType.Error, service, New FieldBusErrorResponse With {
+            .NetworkNumber = networkNumber, .MacAddress = macAddress, .ErrorClass = errorClass, .ErrorCode = errorCode})
+    End Function
+
     ''' <summary>The station device a field bus request addresses: its BACnet network number and MAC address.</summary>
     Private Function FindDevice(networkNumber As Integer, macAddress As Byte()) As XElement
         Dim mac As String = BitConverter.ToString(If(macAddress, New Byte() {})).Replace("-", "")
@@ -209,9 +355,20 @@ Public Class BcpStandInServer
         Return CType(New RequestDecoder().DecodeObject(GetType(T), members), T)
     End Function
 
-    ''' <summary>The client writes an empty string as a bare zero length, others with a two-byte length after it.</summary>
+    ''' <summary>
+    ''' The client writes an empty string as a bare zero length, others with a two-byte length after it. A
+    ''' ReadPropertyMultiple specification is read from its ASN.1 bytes by 008's decoder, other ASN.1 members stay bytes.
+    ''' </summary>
     Private Class RequestDecoder
         Inherits BcpDecoder
+
+        Protected Overrides Sub DecodeMember(member As BcpMemberInfo, obj As Object, stream As IO.Stream)
+            If member.MemberType Is GetType(ReadPropertyMultipleSpecification) Then
+                member.SetValue(obj, Asn.AsnDecoder.Decode(member.MemberType, DecodeByteArray(stream)))
+            Else
+                MyBase.DecodeMember(member, obj, stream)
+            End If
+        End Sub
 
         Protected Overrides Function DecodeString(stream As IO.Stream) As String
             Dim lengthBytes(3) As Byte
