@@ -34,11 +34,11 @@ Public Class BcpStandInServer
     Public Sub New(station As BcpStation, port As Integer)
         m_Station = station
         m_Listener = New TcpListener(IPAddress.Loopback, port)
+        m_Listener.Start()
     End Sub
 
     ''' <summary>Accepts clients until the process ends, one thread per connection.</summary>
     Public Sub Run()
-        m_Listener.Start()
         Do
             Dim client As TcpClient = m_Listener.AcceptTcpClient()
             Dim worker As New Thread(Sub() Serve(client)) With {.IsBackground = True}
