@@ -3,8 +3,8 @@
 ' service class, service, members encoded by 028's BcpEncoder) for the Database services the client opens a
 ' session with: session settings, challenge and digest authentication, server and user info, network tree,
 ' node info, station file list, read, write and delete; and the BACnet field bus services ReadProperty, WriteProperty,
-' ReadPropertyMultiple, AtomicReadFile and AtomicWriteFile (stream access) on the station's devices. Other field bus
-' services are answered ServiceNotImplemented.
+' ReadPropertyMultiple, AtomicReadFile and AtomicWriteFile (stream access) on the station's devices, whose program
+' objects carry out the program changes written to them. Other field bus services are answered ServiceNotImplemented.
 Imports System.Net
 Imports System.Net.Sockets
 Imports System.Security.Cryptography
@@ -270,6 +270,14 @@ Public Class BcpStandInServer
                 device.Add(value)
             End If
             value.SetAttributeValue("value", hex)
+            ' A program object carries out a change request at once: its state becomes the one the request leads to
+            ' and the request goes back to Ready (both application-tagged enumerations).
+            If request.ObjectType = ObjectType.Program AndAlso request.PropertyIdentifier = PropertyIdentifier.ProgramChange Then
+                Dim change As ProgramRequest = CType(CType(request.PropertyValue, Byte()).Last(), ProgramRequest)
+                value.SetAttributeValue("value", "9100")
+                Dim state As XElement = objectProperties.FirstOrDefault(Function(x) CInt(x.Attribute("id")) = PropertyIdentifier.ProgramState)
+                If state IsNot Nothing Then state.SetAttributeValue("value", "91" & CInt(Braretix.Network.Data.Bacnet.Program.GetTargetStateForProgramRequest(change)).ToString("X2"))
+            End If
         End SyncLock
         Return FieldBusAnswer(PduType.SimpleAck, WritePropertyService, New FieldBusSuccessResponse With {.NetworkNumber = request.NetworkNumber, .MacAddress = request.MacAddress})
     End Function
