@@ -2,7 +2,7 @@
 ' frames the client writes (24-byte header: sequence number, total length, request flag; then the payload:
 ' service class, service, members encoded by 028's BcpEncoder) for the Database services the client opens a
 ' session with: session settings, challenge and digest authentication, server and user info, network tree,
-' node info, station file list, read, write and delete; and the BACnet field bus services ReadProperty, WriteProperty,
+' node info, device property read, station file list, read, write and delete; and the BACnet field bus services ReadProperty, WriteProperty,
 ' ReadPropertyMultiple, AtomicReadFile and AtomicWriteFile (stream access) on the station's devices, whose program
 ' objects carry out the program changes written to them. Other field bus services are answered ServiceNotImplemented.
 Imports System.Net
@@ -487,6 +487,16 @@ Public Class BcpStandInServer
                     .NetworkHandle = CStr(network.Attribute("h")),
                     .ParentHandle = If(CStr(node.Parent.Attribute("h")), String.Empty),
                     .LocalDeviceHandle = LocalDeviceHandle(network)}
+
+            Case DatabaseServiceType.ReadProperty
+                ' A device's property as the station's database holds it (the client reads its local device this way).
+                Dim request As Braretix.Network.Data.Bacnet.BcpProtocol.Database.ReadPropertyRequest = Decode(Of Braretix.Network.Data.Bacnet.BcpProtocol.Database.ReadPropertyRequest)(members)
+                Dim device As XElement = m_Station.FindNode(request.DeviceHandle)
+                If device Is Nothing OrElse device.Name <> "Dev" Then Return Failure(DatabaseResponseCode.InvalidDeviceHandle)
+                Dim errorClass As ErrorClass
+                Dim value As Byte() = FindValue(device, CInt(request.ObjectType), request.ObjectInstance, CInt(request.PropertyIdentifier), request.PropertyArrayIndex, errorClass, Nothing)
+                If value Is Nothing Then Return Failure(If(errorClass = ErrorClass.Object, DatabaseResponseCode.ObjectReferenceError, DatabaseResponseCode.PropertyNotFound))
+                Return New Braretix.Network.Data.Bacnet.BcpProtocol.Database.ReadPropertySuccessResponse With {.PropertyValue = value}
 
             Case DatabaseServiceType.ReadFile
                 Dim request As ReadFileRequest = Decode(Of ReadFileRequest)(members)

@@ -4,7 +4,7 @@ Imports Braretix.Network.Data.Bacnet
 
 ''' <summary>
 ''' 008's BACnet services over BCP against the BCP stand-in (stubs/BcpServer) serving its sample station
-''' (BcpStandIn.xml): the device AHU1 (instance 1001) with an analog input and a File object.
+''' (BcpStandIn.xml): the device AHU1 (instance 1001) with an analog input and a File object, the local device Gateway.
 ''' </summary>
 Public Class BcpStandInTests
     Implements IDisposable
@@ -58,6 +58,13 @@ Public Class BcpStandInTests
 
         Assert.Equal(New Byte() {&H4C, &H4F, &H47, 1, 2}, Ahu1.ReadDeviceFile(1, 0, 100, True))
         Assert.Equal(New Byte() {&H47, 1}, Ahu1.ReadDeviceFile(1, 2, 2, True))
+    End Sub
+
+    <Fact>
+    Public Sub LocalDeviceIsReadFromTheStationDatabase()
+        Dim gateway = DirectCast(m_Server.Networks("BACnet").Devices("Gateway"), BacnetDevice)
+
+        Assert.Equal("Gateway", gateway.ReadObjectProperty(New ObjectIdentifier(ObjectType.Device, 1000), PropertyIdentifier.ObjectName, GetType(String)))
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
