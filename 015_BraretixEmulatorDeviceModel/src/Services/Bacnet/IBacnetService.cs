@@ -60,7 +60,7 @@ namespace Braretix.Emulator.Device.Model.Services.Bacnet
         /// <param name="dataOnly">Optional instruction to return only trend log records with "Data" as the type</param>
         /// <param name="descending">Optional instruction to reverse the order of the results</param>
         /// <returns>List of trend log records</returns>
-        IEnumerable<TrendLogRecord> ReadTrendLogs(ObjectType objectType, int objectInstance, DateTime? start, DateTime? stop, int limit, bool dataOnly, bool descending);
+        IEnumerable<TrendLogRecord> ReadTrendLogs(ObjectType objectType, int objectInstance, System.DateTime? start, System.DateTime? stop, int limit, bool dataOnly, bool descending);
 
         /// <summary>
         /// Resets all BACnet object values & overrides

@@ -274,8 +274,8 @@ namespace Braretix.Emulator.Device.Rest.Controllers.Bacnet
 		[Route("objects/{objectType:alpha}/{objectInstance:int}/trend/{start:datetime?}/{stop:datetime?}/{limit:int?}/{dataOnly:bool?}/{descending:bool?}/{encode:alpha?}")]
 		public IHttpActionResult ReadTrendLogsAsync(string objectType,
 			int objectInstance,
-			DateTime? start = null,
-			DateTime? stop = null,
+			System.DateTime? start = null,
+			System.DateTime? stop = null,
 			int limit = int.MaxValue,
 			bool dataOnly = true,
 			bool descending = true,
