@@ -8,7 +8,7 @@ using Braretix.Emulator.Device.Configuration.Common.Extensions;
 namespace Braretix.Emulator.Device.Configuration
 {
 	[DefaultXmlElementPath("Configuration")]
-	public abstract class Resource : Component
+	public abstract class Resource : Braretix.Shared.Properties.Component
 	{
 		#region Public properties
 

@@ -1,7 +1,6 @@
 using System;
 using System.Collections.Generic;
 using System.Linq;
-using Braretix.Shared.v1.Collection;
 using System.Collections.ObjectModel;
 using Braretix.Emulator.Device.DeviceEmulators;
 using System.Reflection;

@@ -20,6 +20,11 @@ namespace Braretix.Emulator.Device.Bacnet.Trending
         /// <summary>
         /// Starts or stops the internal TrendLog clock and reference time period to the logging interval.
         /// </summary>
-        Triggered
+        Triggered,
+
+        /// <summary>
+        /// Samples taken every log interval: the polled kind, named as the IP trend log names it.
+        /// </summary>
+        Interval = Polled
     }
 }

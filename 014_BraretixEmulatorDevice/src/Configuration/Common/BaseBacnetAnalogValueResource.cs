@@ -48,7 +48,7 @@ namespace Braretix.Emulator.Device.Configuration.Common
                 // absent settings reset the values rather than keeping the old ones.
                 CovIncrement.Value = Convert.ToSingle(config.Element("CovIncrement")?.Value);
                 // An unknown or missing unit name falls back to no-units.
-                StandardObject.Unit = UnitsManager.GetUnit(config.Element("Units")?.Value) ?? UnitsManager.GetUnit(EngineeringUnits.NoUnits);
+                StandardObject.Units = UnitsManager.GetUnit(config.Element("Units")?.Value) ?? UnitsManager.GetUnit(EngineeringUnits.NoUnits);
                 StandardObject.RelinquishDefault = Convert.ToSingle(config.Element("RelinquishDefault")?.Value);
                 StandardObject.EventDetectionEnable = Convert.ToBoolean(config.Element("EventDetectionEnable")?.Value);
                 StandardObject.LimitEnable = new BitString<LimitEnable>(Helper.Instance.ReadEnumValues<LimitEnable>(config.Element("LimitEnable")));
@@ -95,7 +95,7 @@ namespace Braretix.Emulator.Device.Configuration.Common
         /// </summary>
         protected override void SetValueOnPriority(PriorityArray priorityArrayProp, int priority, object value)
         {
-            if (priority == Convert.ToInt32(CommandPriority.PrevailingPriority))
+            if (priority == Convert.ToInt32(CommandPriority.MinimumOnOff))
             {
                 throw new Exception(string.Format("The property access denied for this priority {0}.", priority));
             }

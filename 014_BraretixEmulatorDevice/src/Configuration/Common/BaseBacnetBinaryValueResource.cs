@@ -1,14 +1,10 @@
 #region Using Directives
 
-using Braretix.Common;
-using Braretix.Common.Exceptions;
 using Braretix.Emulator;
-using Braretix.Emulator.Core.Context;
 using Braretix.Emulator.Device.Bacnet;
 using Braretix.Emulator.Device.Bacnet.Alarm;
 using Braretix.Emulator.Device.Configuration.Persistency;
 using Braretix.Emulator.Device.Model;
-using Braretix.Emulator.Device.Resource;
 using Braretix.Emulator.Device.Rest;
 using Braretix.Network.Data.Bacnet;
 using Braretix.Shared;
@@ -141,7 +137,7 @@ namespace Braretix.Emulator.Device.Configuration.Common
 
 				if (element.Element("EventEnable") != null)
 				{
-					StandardObject.EventEnable = new BitString<EventTransitionBits>(Helper.Instance.ReadEnumValues<EventTransitionBits>(element.Element("EventEnable")));
+					StandardObject.EventEnable = new BitString<EventTransitionBits>(Model.Helper.Instance.ReadEnumValues<EventTransitionBits>(element.Element("EventEnable")));
 				}
 				if (element.Element("MinimumOffTime") != null)
 				{
@@ -180,7 +176,7 @@ namespace Braretix.Emulator.Device.Configuration.Common
 			{
 				if (Alarm != null)
 				{
-					(Alarm as BacnetBinaryAlarm).AlarmValue = StandardObject.AlarmValue;
+					(Alarm as Braretix.Emulator.Device.Bacnet.Alarm.BacnetBinaryAlarm).AlarmValue = StandardObject.AlarmValue;
 				}
 			};
 		}
@@ -198,7 +194,7 @@ namespace Braretix.Emulator.Device.Configuration.Common
 		/// <exception cref="Exception"></exception>
 		protected override void SetValueOnPriority(PriorityArray priorityArrayProp, int priority, object value)
 		{
-			if (priority == Convert.ToInt32(CommandPriority.Auto))
+			if (priority == Convert.ToInt32(CommandPriority.MinimumOnOff))
 				throw new Exception(string.Format("The property access denied for this priority {0}.", priority));
 
 			if (!Commandable.Value)
@@ -227,7 +223,7 @@ namespace Braretix.Emulator.Device.Configuration.Common
 							// Setting the Auto slot to the new state holds it there for the
 							// minimum time; for example a MinimumOnTime of 30 gives a 30000 ms
 							// interval.
-							priorityArrayProp.Priorities[Convert.ToInt32(CommandPriority.Auto) - 1].Boolean = true;
+							priorityArrayProp.Priorities[Convert.ToInt32(CommandPriority.MinimumOnOff) - 1].Boolean = true;
 							MinimumOnOffTimer.Interval = StandardObject.MinimumOnTime * 1000;
 							MinimumOnOffTimer.Enabled = true;
 						}
@@ -236,7 +232,7 @@ namespace Braretix.Emulator.Device.Configuration.Common
 					{
 						if (StandardObject.MinimumOffTime > 0 && !MinimumOnOffTimer.Enabled)
 						{
-							priorityArrayProp.Priorities[Convert.ToInt32(CommandPriority.Auto) - 1].Boolean = false;
+							priorityArrayProp.Priorities[Convert.ToInt32(CommandPriority.MinimumOnOff) - 1].Boolean = false;
 							MinimumOnOffTimer.Interval = StandardObject.MinimumOffTime * 1000;
 							MinimumOnOffTimer.Enabled = true;
 						}
@@ -273,7 +269,7 @@ namespace Braretix.Emulator.Device.Configuration.Common
 			// When no priority array can be found the hold is not released.
 			PriorityArray priorityArrayProp = (PriorityArray)(StandardObject as StandardBacnetObject)?.Properties.GetPropertyFromIdentifier(PropertyIdentifier.PriorityArray)?.Value;
 			if (priorityArrayProp != null)
-				this.SetNullOnPriority(priorityArrayProp, Convert.ToInt32(CommandPriority.Auto));
+				this.SetNullOnPriority(priorityArrayProp, Convert.ToInt32(CommandPriority.MinimumOnOff));
 		}
 
 		protected override void SetNullOnPriority(PriorityArray priorityArrayProp, int priority)

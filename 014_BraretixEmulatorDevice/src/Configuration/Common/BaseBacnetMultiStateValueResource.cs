@@ -1,6 +1,5 @@
 #region Using Directives
 
-using Braretix.Common;
 using Braretix.Emulator;
 using Braretix.Emulator.Device.Bacnet;
 using Braretix.Emulator.Device.Bacnet.Alarm;
@@ -103,7 +102,7 @@ namespace Braretix.Emulator.Device.Configuration.Common
 
 				if (element.Element("EventEnable") != null)
 				{
-					StandardObject.EventEnable = new BitString<EventTransitionBits>(Helper.Instance.ReadEnumValues<EventTransitionBits>(element.Element("EventEnable")));
+					StandardObject.EventEnable = new BitString<EventTransitionBits>(Model.Helper.Instance.ReadEnumValues<EventTransitionBits>(element.Element("EventEnable")));
 				}
 				
 				
@@ -136,7 +135,7 @@ namespace Braretix.Emulator.Device.Configuration.Common
 		{
 			// The Auto priority is reserved for the internal minimum on/off hold and cannot be
 			// written from outside.
-			if (priority == Convert.ToInt32(CommandPriority.Auto))
+			if (priority == Convert.ToInt32(CommandPriority.MinimumOnOff))
 				throw new Exception(string.Format("The property access denied for this priority {0}.", priority));
 
 			// A non-commandable object keeps its value at priority 1, so every write lands there.
@@ -203,19 +202,19 @@ namespace Braretix.Emulator.Device.Configuration.Common
 
 		protected override void OnAlarmSetup()
 		{
-			(Alarm as BacnetMultiStateAlarm).FaultChangedEventHandler += Alarm_FaultChangedEventHandler;
+			(Alarm as Braretix.Emulator.Device.Bacnet.Alarm.BacnetMultiStateAlarm).FaultChangedEventHandler += Alarm_FaultChangedEventHandler;
 		}
 
 		void Alarm_FaultChangedEventHandler(object sender, EventhangedEventArgs args)
 		{
-			UpdateStatusFlag(args, StatusFlags.Fault);
+			UpdateStatusFlag(args, Network.Data.Bacnet.StatusFlags.Fault);
 		}
 
 		protected override void CleanAlarm()
 		{
 			if (Alarm != null)
 			{
-				(Alarm as BacnetMultiStateAlarm).FaultChangedEventHandler -= Alarm_FaultChangedEventHandler;
+				(Alarm as Braretix.Emulator.Device.Bacnet.Alarm.BacnetMultiStateAlarm).FaultChangedEventHandler -= Alarm_FaultChangedEventHandler;
 			}
 			base.CleanAlarm();
 		}		

@@ -430,7 +430,7 @@ namespace Braretix.Emulator.Device.Configuration.Common
             TrendLogRecord result = new TrendLogRecord()
             {
                 RecordType = this.TrendLogRecordType,
-                TimeStamp = DateTime.Now.ToUniversalTime(),
+                TimeStamp = System.DateTime.Now.ToUniversalTime(),
                 Value = this.ActualEffectiveValue.Value,
                 StatusFlags = this.StatusFlags.ToList()
             };

@@ -5,7 +5,6 @@ using Braretix.Emulator.Device.Configuration.Common.Extensions;
 using Braretix.Emulator.Device.Configuration.IP.Extensions;
 using Braretix.Emulator.Device.ControlEngine.IP;
 using Braretix.Emulator.Device.ControlEngine.StackBased;
-using Braretix.Emulator.Device.Services.Gpl;
 using Braretix.Emulator.Device.DeviceEmulators;
 using Braretix.Emulator.Device.DeviceEmulators.IP;
 using Braretix.Emulator.Device.Model;
@@ -177,7 +176,7 @@ namespace Braretix.Emulator.Device.Configuration.IP
         {
             // The high and low limits only take part when their LimitEnable bit is set; the
             // normal-return delay comes from configuration rather than the BACnet object.
-            return new BacnetAnalogAlarm(StandardObject.EventDetectionEnable,
+            return new Braretix.Emulator.Device.Bacnet.Alarm.BacnetAnalogAlarm(StandardObject.EventDetectionEnable,
                 StandardObject.LimitEnable.Contains(LimitEnable.HighLimitEnable), StandardObject.HighLimit,
                 StandardObject.LimitEnable.Contains(LimitEnable.LowLimitEnable), StandardObject.LowLimit,
                 StandardObject.Deadband,

@@ -182,7 +182,7 @@ namespace Braretix.Emulator.Device.Configuration.IP
 
 		protected override IAlarm CreateAlarmObject()
 		{
-			return new BacnetBinaryAlarm(StandardObject.EventDetectionEnable, StandardObject.AlarmValue, (int)StandardObject.TimeDelay, TimeDelayNormal.Value, Manager.Emulator.GetService<TimeService>());
+			return new Braretix.Emulator.Device.Bacnet.Alarm.BacnetBinaryAlarm(StandardObject.EventDetectionEnable, StandardObject.AlarmValue, (int)StandardObject.TimeDelay, TimeDelayNormal.Value, Manager.Emulator.GetService<TimeService>());
 		}
 
 		#endregion

@@ -147,7 +147,7 @@ namespace Braretix.Emulator.Device.Configuration.IP
 		/// </summary>
 		protected override IAlarm CreateAlarmObject()
 		{
-			return new BacnetMultiStateAlarm(StandardObject.EventDetectionEnable, StandardObject.AlarmValues.ToList(), StandardObject.FaultValues, (int)StandardObject.TimeDelay, TimeDelayNormal.Value, Manager.Emulator.GetService<TimeService>());
+			return new Braretix.Emulator.Device.Bacnet.Alarm.BacnetMultiStateAlarm(StandardObject.EventDetectionEnable, StandardObject.AlarmValues.ToList(), StandardObject.FaultValues, (int)StandardObject.TimeDelay, TimeDelayNormal.Value, Manager.Emulator.GetService<TimeService>());
 		}
 
 		#endregion

@@ -1,8 +1,5 @@
 using Braretix.Emulator.Device.Configuration.Common;
-using Braretix.Emulator.Device.ControlEngine.Scheduling;
 using Braretix.Network.Data.Bacnet;
-using Braretix.Network.Data.Bacnet.Csp;
-using Braretix.Network.Data.Bacnet.Datalink.MSTP;
 using System;
 using System.Linq;
 
@@ -12,7 +9,6 @@ using Braretix.Emulator.Device.ControlEngine.StackBased;
 using Braretix.Emulator.Device.Model;
 using Braretix.Emulator.Device.DeviceEmulators;
 using Braretix.Emulator.Device.DeviceEmulators.MSTP;
-using Braretix.Emulator.Device.ControlEngine.Engine;
 
 namespace Braretix.Emulator.Device.Configuration.MSTP
 {
@@ -124,7 +120,7 @@ namespace Braretix.Emulator.Device.Configuration.MSTP
         protected override IAlarm CreateAlarmObject()
         {
             return
-                new BacnetAnalogAlarm(StandardObject.EventDetectionEnable,
+                new Braretix.Emulator.Device.Bacnet.Alarm.BacnetAnalogAlarm(StandardObject.EventDetectionEnable,
                                          StandardObject.LimitEnable.Contains(LimitEnable.HighLimitEnable), StandardObject.HighLimit,
                                          StandardObject.LimitEnable.Contains(LimitEnable.LowLimitEnable), StandardObject.LowLimit, StandardObject.Deadband,
                                          (int)StandardObject.TimeDelay,

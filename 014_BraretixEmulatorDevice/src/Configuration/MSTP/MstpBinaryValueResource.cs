@@ -1,9 +1,6 @@
 using Braretix.Emulator.Device.Configuration.Common;
 using Braretix.Network.Data.Bacnet;
-using Braretix.Network.Data.Bacnet.Datalink.MSTP;
 using System;
-using Braretix.Emulator.Device.ControlEngine.Scheduling;
-using Braretix.Network.Data.Bacnet.Csp;
 using Braretix.Emulator.Device.Bacnet.Alarm;
 using Braretix.Emulator.Device.ControlEngine.MSTP;
 using Braretix.Emulator.Device.ControlEngine.StackBased;
@@ -129,7 +126,7 @@ namespace Braretix.Emulator.Device.Configuration.MSTP
         protected override IAlarm CreateAlarmObject()
         {
             return
-                new BacnetBinaryAlarm(StandardObject.EventDetectionEnable,
+                new Braretix.Emulator.Device.Bacnet.Alarm.BacnetBinaryAlarm(StandardObject.EventDetectionEnable,
                                       StandardObject.AlarmValue,
                                       (int)StandardObject.TimeDelay,
                                       0,

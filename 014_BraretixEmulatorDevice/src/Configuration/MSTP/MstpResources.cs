@@ -2,16 +2,10 @@ using System;
 using System.Linq;
 using Braretix.Emulator.Device.DeviceEmulators;
 using Braretix.Emulator.Device.Bacnet;
-using Braretix.Emulator.Device.Rest.Attributes;
-using Braretix.Emulator.Device.SCXML;
-using Braretix.Emulator.Device.Store;
 using Braretix.Emulator.Device.Model;
 using Braretix.Network.Data.Bacnet;
-using Braretix.Shared.v1.Collection;
 using Braretix.Emulator.Device.Configuration.Common;
-using Braretix.Emulator.Device.DeviceEmulators.XMLSchema;
 using Braretix.Emulator.Device.Bacnet.Alarm;
-using Braretix.Emulator.Device.Bacnet.Exception;
 using Braretix.Emulator.Device.FileSystem;
 using Braretix.Emulator.Device.ControlEngine.MSTP;
 using Braretix.Emulator.Device.DeviceEmulators.MSTP;
@@ -167,7 +161,7 @@ namespace Braretix.Emulator.Device.Configuration.MSTP
 
         protected override IAlarm CreateAlarmObject()
         {
-            return new BacnetMultiStateAlarm(StandardObject.EventDetectionEnable, StandardObject.AlarmValues.ToList(), StandardObject.FaultValues, (int)StandardObject.TimeDelay, 0,
+            return new Braretix.Emulator.Device.Bacnet.Alarm.BacnetMultiStateAlarm(StandardObject.EventDetectionEnable, StandardObject.AlarmValues.ToList(), StandardObject.FaultValues, (int)StandardObject.TimeDelay, 0,
                     Manager.Emulator.GetService<TimeService>());
         }
     }

@@ -9,11 +9,9 @@ using Braretix.Emulator.Device.Configuration;
 using Braretix.Emulator.Device.Configuration.IP.IO;
 using Braretix.Emulator.Device.ControlEngine;
 using Braretix.Emulator.Device.ControlEngine.StackBased;
-using Braretix.Emulator.Device.DeviceEmulators.Bacnet;
 using Braretix.Emulator.Device.DeviceEmulators.IP;
 using Braretix.Emulator.Device.DeviceEmulators;
 using Braretix.Emulator.Device.FileSystem;
-using Braretix.Emulator.Device.Scheduling.IP;
 
 namespace Braretix.Emulator.Device.ControlEngine.IP
 {

@@ -53,6 +53,10 @@ namespace Braretix.Emulator.Device.ControlEngine.IP
         HardwareInputEventState = 15,
         HardwareInputReliability = 16,
         HardwareInputUpdateReceived = 129,
+        /// <summary>
+        /// The input base resource's update-received slot: same as HardwareInputUpdateReceived.
+        /// </summary>
+        UpdateReceived = HardwareInputUpdateReceived,
         HardwareInputValueTriggerBroadcast = 174,
         HardwareInputChangeOfStateCount = 181,
         HardwareInputElapsedActiveTime = 182,
@@ -172,6 +176,13 @@ namespace Braretix.Emulator.Device.ControlEngine.IP
         InternalActuatorPriorityOverride = 91,
         InternalActuatorCommandAlarmInhibit = 219,
         InternalActuatorPositionAlarmInhibit = 218,
+        /// <summary>
+        /// Damper type bytes and pressure max scale: written by the resources' configuration only, the engine
+        /// ignores them (free slots).
+        /// </summary>
+        InternalActuatorDamperTypeMsb = 119,
+        InternalActuatorDamperTypeLsb = 120,
+        DiffPressureMaxScale = 121,
 
         /// <summary>
         /// These three members alias 92 to 94 above. Members with the same value are the same enum

@@ -9,10 +9,8 @@ using Braretix.Emulator.Device.Configuration;
 using Braretix.Emulator.Device.Configuration.MSTP.IO;
 using Braretix.Emulator.Device.ControlEngine.StackBased;
 using Braretix.Emulator.Device.DeviceEmulators;
-using Braretix.Emulator.Device.DeviceEmulators.Bacnet;
 using Braretix.Emulator.Device.DeviceEmulators.MSTP;
 using Braretix.Emulator.Device.FileSystem;
-using Braretix.Emulator.Device.Scheduling.MSTP;
 using Braretix.Network.Data.Bacnet;
 
 namespace Braretix.Emulator.Device.ControlEngine.MSTP

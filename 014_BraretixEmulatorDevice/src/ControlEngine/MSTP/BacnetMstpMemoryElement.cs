@@ -131,6 +131,10 @@ namespace Braretix.Emulator.Device.ControlEngine.MSTP
 
         DiffPressureZeroCalib = 76,
         DiffPressureValue = 77,
+        /// <summary>
+        /// Sensor id of the pressure sensor: accepted and ignored by the resource (free slot).
+        /// </summary>
+        DiffPressureSensorId = 178,
 
         InternalActuatorDamperPosition = 78,
         InternalActuatorGetOpen = 79,
@@ -195,6 +199,10 @@ namespace Braretix.Emulator.Device.ControlEngine.MSTP
         LightOutputFunction = 135,
         LightOutputFlag = 136,
         LightOutputReliability = 137,
+        /// <summary>
+        /// Reliability write that also erases the control properties; handled as LightOutputReliability (free slot).
+        /// </summary>
+        LightOutputReliabilityEraseCtrlProperties = 177,
         LightOutputEventState = 138,
         LightOutputPriorityOverride = 139,
         LightOutputForceExecute = 140,

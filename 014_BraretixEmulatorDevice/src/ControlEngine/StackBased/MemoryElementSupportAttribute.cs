@@ -21,7 +21,7 @@ namespace Braretix.Emulator.Device.ControlEngine.StackBased
                 };
         }
 
-        public MemoryElementSupportAttribute (Enum memoryElement)
+        public MemoryElementSupportAttribute (object memoryElement)
         {
             MemoryElements = new int[1];
             MemoryElements[0] = Convert.ToInt32 (memoryElement);

@@ -37,8 +37,8 @@ namespace Braretix.Emulator.Device.Rest.Bacnet
             base(emulator)
         {
             // By default, automatically send local date/time for the device
-            RegisterAutoPropertyRead(ObjectType.Device, PropertyIdentifier.LocalDate, (instance) => DateInfo.FromSystemDate(DateTime.Now));
-            RegisterAutoPropertyRead(ObjectType.Device, PropertyIdentifier.LocalTime, (instance) => TimeInfo.FromSystemDate(DateTime.Now));
+            RegisterAutoPropertyRead(ObjectType.Device, PropertyIdentifier.LocalDate, (instance) => DateInfo.FromSystemDate(System.DateTime.Now));
+            RegisterAutoPropertyRead(ObjectType.Device, PropertyIdentifier.LocalTime, (instance) => TimeInfo.FromSystemDate(System.DateTime.Now));
         }
 
 
@@ -99,7 +99,7 @@ namespace Braretix.Emulator.Device.Rest.Bacnet
                 return
                     AsnEncoder.Encode(
                         Emulator.GetService<BacnetDatabase>()
-                            .GetObject(objectType, objectInstance)
+                            .GetObject(objectType, objectInstance, false)
                             .Properties.GetPropertyFromIdentifier(propertyId)
                             .Value);
         }
@@ -256,7 +256,7 @@ namespace Braretix.Emulator.Device.Rest.Bacnet
         /// <returns>
         /// The trend logs
         /// </returns>
-        public IEnumerable<TrendLogRecord> ReadTrendLogs(ObjectType objectType, int objectInstance, DateTime? start, DateTime? stop, int limit, bool dataOnly, bool descending)
+        public IEnumerable<TrendLogRecord> ReadTrendLogs(ObjectType objectType, int objectInstance, System.DateTime? start, System.DateTime? stop, int limit, bool dataOnly, bool descending)
         {
             using (var ctx = new DeviceEmulatorContext())
             {
@@ -264,8 +264,8 @@ namespace Braretix.Emulator.Device.Rest.Bacnet
                 var query = ctx.TrendLogRecords.Include(x => x.StatusFlags)
                     .Where(trendLogRecord => ((int)trendLogRecord.BacnetObjectIdentifier.ObjectType) == ((int)objectType) &&
                                                                 trendLogRecord.BacnetObjectIdentifier.InstanceId == objectInstance &&
-                                                                trendLogRecord.TimeStamp >= (start ?? DateTime.MinValue) &&
-                                                                trendLogRecord.TimeStamp <= (stop ?? DateTime.Now));
+                                                                trendLogRecord.TimeStamp >= (start ?? System.DateTime.MinValue) &&
+                                                                trendLogRecord.TimeStamp <= (stop ?? System.DateTime.Now));
                 query = (descending) ? query.OrderByDescending(rec => rec.TrendLogId) : query.OrderBy(rec => rec.TrendLogId);
                 query = query.Take(limit);
 

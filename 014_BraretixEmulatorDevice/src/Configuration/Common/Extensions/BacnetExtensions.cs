@@ -131,7 +131,7 @@ namespace Braretix.Emulator.Device.Configuration.Common.Extensions
             {
                 if (analogResource.BacnetResource.Alarm != null)
                 {
-                    (analogResource.BacnetResource.Alarm as BacnetAnalogAlarm).Setpoint = alarmSetpoint.Value;
+                    (analogResource.BacnetResource.Alarm as Braretix.Emulator.Device.Bacnet.Alarm.BacnetAnalogAlarm).Setpoint = alarmSetpoint.Value;
                 }
             };
             return alarmSetpoint;
@@ -140,7 +140,7 @@ namespace Braretix.Emulator.Device.Configuration.Common.Extensions
         /// <summary>
         /// Extract Object Identifier from attributes or null
         /// </summary>
-        public static ObjectIdentifier ExtractObjectIdentifier(XElement element)
+        public static ObjectIdentifier ExtractObjectIdentifier(this XElement element)
         {
             var defaultObjectNamestring = element?.Element("ObjectIdentifier")?.Value;
             // The expected text is "Type,Number"; without a comma or with an unknown type name,

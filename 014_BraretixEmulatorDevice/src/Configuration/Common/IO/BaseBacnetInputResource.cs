@@ -145,7 +145,7 @@ namespace Braretix.Emulator.Device.Configuration.Common.IO
                 if (this.AsAnalogInput!=null)
                 {
                     //seetting templates
-                    AsAnalogInput.Unit = UnitsManager.GetUnit(configurationElement.Element("Units")?.Value) ?? UnitsManager.GetUnit(EngineeringUnits.NoUnits);
+                    AsAnalogInput.Units = UnitsManager.GetUnit(configurationElement.Element("Units")?.Value) ?? UnitsManager.GetUnit(EngineeringUnits.NoUnits);
                     // Convert on a missing element receives null and yields false or 0, so absent
                     // limits, delays and flags become zero values rather than errors.
                     AsAnalogInput.EventDetectionEnable = Convert.ToBoolean(configurationElement.Element("EventDetectionEnable")?.Value);
@@ -292,7 +292,7 @@ namespace Braretix.Emulator.Device.Configuration.Common.IO
                 this.AlarmValueProperty.ValueChanged += (_,__) =>
                                                         {
                                                             if (this.Alarm != null)
-                                                                (this.Alarm as BacnetBinaryAlarm).AlarmValue = this.AlarmValueProperty.Value;
+                                                                (this.Alarm as Braretix.Emulator.Device.Bacnet.Alarm.BacnetBinaryAlarm).AlarmValue = this.AlarmValueProperty.Value;
                                                         };
         }
 
@@ -425,16 +425,16 @@ namespace Braretix.Emulator.Device.Configuration.Common.IO
                 // The alarm is built from the values loaded by UpdateConfiguration, so it must be
                 // created after configuration has run. Later edits to limits are not passed on,
                 // except the binary alarm value handled above.
-                return new BacnetAnalogAlarm(this.AsAnalogInput.EventDetectionEnable, this.AsAnalogInput.LimitEnable.Contains(LimitEnable.HighLimitEnable), this.AsAnalogInput.HighLimit, this.AsAnalogInput.LimitEnable.Contains(LimitEnable.LowLimitEnable), this.AsAnalogInput.LowLimit, this.AsAnalogInput.Deadband, (int)this.AsAnalogInput.TimeDelay, this.TimeDelayNormal.Value, Manager.Emulator.GetService<TimeService>());
+                return new Braretix.Emulator.Device.Bacnet.Alarm.BacnetAnalogAlarm(this.AsAnalogInput.EventDetectionEnable, this.AsAnalogInput.LimitEnable.Contains(LimitEnable.HighLimitEnable), this.AsAnalogInput.HighLimit, this.AsAnalogInput.LimitEnable.Contains(LimitEnable.LowLimitEnable), this.AsAnalogInput.LowLimit, this.AsAnalogInput.Deadband, (int)this.AsAnalogInput.TimeDelay, this.TimeDelayNormal.Value, Manager.Emulator.GetService<TimeService>());
             }
             else if (this.StandardObject is BinaryInput)
             {
-                return new BacnetBinaryAlarm(this.AsBinaryInput.EventDetectionEnable, this.AsBinaryInput.AlarmValue, (int)this.AsBinaryInput.TimeDelay, this.TimeDelayNormal.Value, Manager.Emulator.GetService<TimeService>());
+                return new Braretix.Emulator.Device.Bacnet.Alarm.BacnetBinaryAlarm(this.AsBinaryInput.EventDetectionEnable, this.AsBinaryInput.AlarmValue, (int)this.AsBinaryInput.TimeDelay, this.TimeDelayNormal.Value, Manager.Emulator.GetService<TimeService>());
             }
             else if (this.StandardObject is MultiStateInput)
             {
                 // A copy of the alarm values is passed; the fault values are passed directly.
-                return new BacnetMultiStateAlarm(this.AsMultiStateInput.EventDetectionEnable, this.AsMultiStateInput.AlarmValues.ToList(), this.AsMultiStateInput.FaultValues, (int)this.AsMultiStateInput.TimeDelay, this.TimeDelayNormal.Value, Manager.Emulator.GetService<TimeService>());
+                return new Braretix.Emulator.Device.Bacnet.Alarm.BacnetMultiStateAlarm(this.AsMultiStateInput.EventDetectionEnable, this.AsMultiStateInput.AlarmValues.ToList(), this.AsMultiStateInput.FaultValues, (int)this.AsMultiStateInput.TimeDelay, this.TimeDelayNormal.Value, Manager.Emulator.GetService<TimeService>());
             }
 
             // Reached only when no input object backs the resource.
@@ -449,7 +449,7 @@ namespace Braretix.Emulator.Device.Configuration.Common.IO
             // status flag.
             if (this.SignalCategory == SignalCategoryEnum.MultiState)
             {
-                (this.Alarm as BacnetMultiStateAlarm).FaultChangedEventHandler += Alarm_FaultChangedEventHandler;
+                (this.Alarm as Braretix.Emulator.Device.Bacnet.Alarm.BacnetMultiStateAlarm).FaultChangedEventHandler += Alarm_FaultChangedEventHandler;
             }
         }
         /// <summary>
@@ -459,7 +459,7 @@ namespace Braretix.Emulator.Device.Configuration.Common.IO
         /// <param name="args">The <see cref="EventhangedEventArgs"/> instance containing the event data.</param>
         private void Alarm_FaultChangedEventHandler(object sender, EventhangedEventArgs args)
         {
-            this.UpdateStatusFlag(args, StatusFlags.Fault);
+            this.UpdateStatusFlag(args, Network.Data.Bacnet.StatusFlags.Fault);
         }
 
         public override void WriteProperty(PropertyIdentifier propertyId, int arrayIndex, int priority, object value)
@@ -486,8 +486,8 @@ namespace Braretix.Emulator.Device.Configuration.Common.IO
         {           
             // Unsubscribe before the base cleanup, so the old alarm no longer updates the status
             // flags.
-            if(this.Alarm is BacnetMultiStateAlarm)
-                ((BacnetMultiStateAlarm)this.Alarm).FaultChangedEventHandler -= Alarm_FaultChangedEventHandler;
+            if(this.Alarm is Braretix.Emulator.Device.Bacnet.Alarm.BacnetMultiStateAlarm)
+                ((Braretix.Emulator.Device.Bacnet.Alarm.BacnetMultiStateAlarm)this.Alarm).FaultChangedEventHandler -= Alarm_FaultChangedEventHandler;
             base.CleanAlarm();
 
         }

@@ -18,6 +18,19 @@ namespace Braretix.Emulator.Device.Configuration.Common.IO
     public abstract class BaseBacnetOutputResource : BaseBacnetIOResource
     {
         /// <summary>
+        /// Output slots by meaning, for the resources that hand their own slots on to this base
+        /// (the MS/TP sunblind output). The base keeps no action or translation slot: those read NaN.
+        /// </summary>
+        public enum MemoryElement
+        {
+            PresentValue = ResourceConstants.Resources.HardwareOutput,
+            PriorityOverride = ResourceConstants.Resources.HardwareOutputPriority,
+            Feedback = ResourceConstants.Resources.OutputResourceSetpoint,
+            Action = -1,
+            Translation = -2
+        }
+
+        /// <summary>
         /// Stays null until a configuration with a Configuration element has been applied; reading
         /// ObjectType before that throws.
         /// </summary>
@@ -112,7 +125,7 @@ namespace Braretix.Emulator.Device.Configuration.Common.IO
                 {
                     // An unknown or missing Units element falls back to NoUnits instead of leaving
                     // Unit null.
-                    AsAnalogOutput.Unit = UnitsManager.GetUnit(configurationElement.Element("Units")?.Value) ?? UnitsManager.GetUnit(EngineeringUnits.NoUnits);
+                    AsAnalogOutput.Units = UnitsManager.GetUnit(configurationElement.Element("Units")?.Value) ?? UnitsManager.GetUnit(EngineeringUnits.NoUnits);
                     // Convert.ToSingle and Convert.ToUInt32 return 0 for a missing element, and
                     // Convert.ToBoolean returns false, so absent limits read as zero and detection
                     // as disabled.
@@ -199,7 +212,7 @@ namespace Braretix.Emulator.Device.Configuration.Common.IO
                     {
                         Alarm.IsEnabled = true;
                     }
-                    (Alarm as BacnetBinaryAlarm).AlarmValue = Feedback.Value == BinaryPV.Active ? BinaryPV.Inactive : BinaryPV.Active;
+                    (Alarm as Braretix.Emulator.Device.Bacnet.Alarm.BacnetBinaryAlarm).AlarmValue = Feedback.Value == BinaryPV.Active ? BinaryPV.Inactive : BinaryPV.Active;
                 }
             };
         }
@@ -372,13 +385,13 @@ namespace Braretix.Emulator.Device.Configuration.Common.IO
             {
                 // Alarm limits and timing are taken from the values loaded by UpdateConfiguration,
                 // so the alarm has to be created after configuration.
-                return new BacnetAnalogAlarm(AsAnalogOutput.EventDetectionEnable, AsAnalogOutput.LimitEnable.Contains(LimitEnable.HighLimitEnable), AsAnalogOutput.HighLimit, AsAnalogOutput.LimitEnable.Contains(LimitEnable.LowLimitEnable), AsAnalogOutput.LowLimit, AsAnalogOutput.Deadband, (int)AsAnalogOutput.TimeDelay, TimeDelayNormal.Value, Manager.Emulator.GetService<TimeService>());
+                return new Braretix.Emulator.Device.Bacnet.Alarm.BacnetAnalogAlarm(AsAnalogOutput.EventDetectionEnable, AsAnalogOutput.LimitEnable.Contains(LimitEnable.HighLimitEnable), AsAnalogOutput.HighLimit, AsAnalogOutput.LimitEnable.Contains(LimitEnable.LowLimitEnable), AsAnalogOutput.LowLimit, AsAnalogOutput.Deadband, (int)AsAnalogOutput.TimeDelay, TimeDelayNormal.Value, Manager.Emulator.GetService<TimeService>());
             }
             else if (SignalCategory == SignalCategoryEnum.Binary)
             {
                 // The binary alarm starts with Active as its alarm value; Feedback changes then
                 // update it.
-                return new BacnetBinaryAlarm(AsBinaryOutput.EventDetectionEnable, BinaryPV.Active, (int)AsBinaryOutput.TimeDelay, TimeDelayNormal.Value, Manager.Emulator.GetService<TimeService>());
+                return new Braretix.Emulator.Device.Bacnet.Alarm.BacnetBinaryAlarm(AsBinaryOutput.EventDetectionEnable, BinaryPV.Active, (int)AsBinaryOutput.TimeDelay, TimeDelayNormal.Value, Manager.Emulator.GetService<TimeService>());
             }
             else
             {
@@ -422,7 +435,7 @@ namespace Braretix.Emulator.Device.Configuration.Common.IO
         protected override void SetValueOnPriority(PriorityArray priorityArrayProp, int priority, object value)
         {
             // Verify whether access denied priority is allocated already, this priority can be only relinquished
-            if (priority == Convert.ToInt32(CommandPriority.PriorityLevel_F))
+            if (priority == Convert.ToInt32(CommandPriority.MinimumOnOff))
             {
                 throw new Exception($"The property access denied for this priority {priority}.");
             }

@@ -181,7 +181,7 @@ namespace Braretix.Emulator.Device.Configuration.IP.IO
             // which is latch the value until a blindcommand is given afterward with the value set from present-value.
             if (memoryElementType == 141)
             {
-                this.WriteProperty(PropertyIdentifier.PresentValue, priority: priority, value: this.m_LatchedValue);
+                this.WriteProperty(PropertyIdentifier.PresentValue, arrayIndex: -1, priority: priority, value: this.m_LatchedValue);
                 return false;
             }
 
@@ -274,7 +274,7 @@ namespace Braretix.Emulator.Device.Configuration.IP.IO
             // which is latch the value until a force execute is given afterward with the value set from present-value.
             if (memoryElementType == 135)
             {
-                this.WriteProperty(PropertyIdentifier.PresentValue, priority: priority, value: this.m_LatchedValue);
+                this.WriteProperty(PropertyIdentifier.PresentValue, arrayIndex: -1, priority: priority, value: this.m_LatchedValue);
                 return false;
             }
 

@@ -278,8 +278,8 @@ namespace Braretix.Emulator.Device.Configuration.IP.Pid
             // Value is NaN when no effective value has been set yet.
             return new TrendLogRecord
             {
-                RecordType = Network.Data.Bacnet.TrendLogRecordType.TriggerLogging,
-                TimeStamp = DateTime.Now.ToUniversalTime(),
+                RecordType = Network.Data.Bacnet.TrendLogRecordType.RealValue,
+                TimeStamp = System.DateTime.Now.ToUniversalTime(),
                 Value = this.ActualEffectiveValue.GetValueOrDefault(Single.NaN),
                 StatusFlags = ((Network.Data.Bacnet.BitString<Network.Data.Bacnet.StatusFlags>)this.StandardObject.Properties.GetPropertyFromIdentifier(Network.Data.Bacnet.PropertyIdentifier.StatusFlags).Value).ToList()
             };

@@ -23,8 +23,8 @@ namespace Braretix.Emulator.Device.Configuration.MSTP.Conversion
             {
                 StateTextEnumerationList.Add(new StateTextEnumeration()
                 {
-                    EnumId = BinaryConverter.ToInt16(data, i),
-                    StartIndex = BinaryConverter.ToInt16(data, i + 2),
+                    EnumId = BinaryConverter.ToInt16(data, i, Endianness.BigEndian),
+                    StartIndex = BinaryConverter.ToInt16(data, i + 2, Endianness.BigEndian),
                     Length = data[i + 4],
                 });
             }

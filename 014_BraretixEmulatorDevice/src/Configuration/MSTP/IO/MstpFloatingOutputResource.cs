@@ -5,7 +5,6 @@ using Braretix.Emulator.Device.DeviceEmulators;
 using Braretix.Emulator.Device.DeviceEmulators.MSTP;
 using Braretix.Emulator.Device.Configuration.Common.IO;
 using Braretix.Emulator.Device.ControlEngine;
-using Braretix.Network.Bacnet.Services.ObjectManagement;
 using Braretix.Network.Data.Bacnet;
 using Braretix.Emulator.Device;
 

@@ -10,7 +10,6 @@ using Braretix.Network.Data.Bacnet.Services;
 using Braretix.Emulator.Device.Configuration.Common;
 using Braretix.Shared.Properties;
 using Braretix.Emulator.Device.ControlEngine;
-using Braretix.Network.Bacnet.Services.ObjectManagement;
 
 namespace Braretix.Emulator.Device.Configuration.MSTP.IO
 {

@@ -224,7 +224,7 @@ namespace Braretix.Emulator.Device.Configuration.MSTP.Conversion.Converters
         protected void SetupEventConfig(XElement configuration)
         {
             // Resources without a category carry no event block.
-            if (Category == SignalCategoryEnum.None)
+            if (Category == SignalCategoryEnum.Disconnected)
                 return;
 
             configuration.Add(new XElement("TimeDelay", BinaryConverter.ToUInt16(Data, this.EventNotificationStartPosition, Endianness.BigEndian)));
