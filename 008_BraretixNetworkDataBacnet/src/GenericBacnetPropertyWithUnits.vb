@@ -182,6 +182,34 @@ Public Class GenericBacnetPropertyWithUnits(Of T)
     End Sub
 
     ''' <summary>
+    ''' Stores a value already in base units, without conversion.
+    ''' </summary>
+    Public Sub FastSetBaseValue(value As Object) Implements IPropertyWithUnits.FastSetBaseValue
+        MyBase.FastSetValue(value)
+    End Sub
+
+    ''' <summary>
+    ''' Gets the stored base value converted to the given unit.
+    ''' </summary>
+    Public Function GetValueForUnit(unit As Unit) As Object Implements IPropertyWithUnits.GetValueForUnit
+        Dim value As Double = CDbl(MyBase.GetValue)
+        If (unit IsNot Nothing) AndAlso (Me.BaseUnits IsNot Nothing) Then
+            value = Me.BaseUnits.ConvertValue(value, unit)
+        End If
+        Return value
+    End Function
+
+    ''' <summary>
+    ''' Stores a value given in the given unit, converted to base units.
+    ''' </summary>
+    Public Sub SetValueFromUnit(value As Object, unit As Unit) Implements IPropertyWithUnits.SetValueFromUnit
+        If (unit IsNot Nothing) AndAlso (Me.BaseUnits IsNot Nothing) Then
+            value = unit.ConvertValue(CDbl(value), Me.BaseUnits)
+        End If
+        MyBase.SetValue(value)
+    End Sub
+
+    ''' <summary>
     '''Change the property to either SI or US (depending on the Measurement system). 
     ''' </summary>
     Public Overridable Sub ChangeMeasurementSystem(ByVal newSystem As MeasurementSystem) Implements IPropertyWithUnits.ChangeMeasurementSystem
@@ -206,7 +234,7 @@ Public Class GenericBacnetPropertyWithUnits(Of T)
     '''  Set the units which which the value is the base units.
     ''' </summary>
     ''' <param name="units">The base units.</param>
-    Public Sub SetBaseUnits(units As Unit)
+    Public Sub SetBaseUnits(units As Unit) Implements IPropertyWithUnits.SetBaseUnits
         '' Set the base units
         Me.m_BaseUnits = units
 

@@ -25,4 +25,16 @@ Public Interface IPropertyWithUnits
   ''' <summary> Changes the measurement system. </summary>
   Sub ChangeMeasurementSystem(ByVal newSystem As MeasurementSystem)
 
+  ''' <summary> Gets the value expressed in the given unit. </summary>
+  Function GetValueForUnit(ByVal unit As Unit) As Object
+
+  ''' <summary> Sets the value from one expressed in the given unit. </summary>
+  Sub SetValueFromUnit(ByVal value As Object, ByVal unit As Unit)
+
+  ''' <summary> Stores a value already in <see cref="BaseUnits"/>, without conversion. </summary>
+  Sub FastSetBaseValue(ByVal value As Object)
+
+  ''' <summary> Sets the units that the property holds the value in. </summary>
+  Sub SetBaseUnits(ByVal units As Unit)
+
 End Interface

@@ -135,8 +135,30 @@ Public Class PropertyWithUnits(Of T)
     ''' <summary>
     ''' Stores a value already in base units, without conversion or notification.
     ''' </summary>
-    Public Sub FastSetBaseValue(ByVal value As Object)
+    Public Sub FastSetBaseValue(ByVal value As Object) Implements IPropertyWithUnits.FastSetBaseValue
         MyBase.FastSetValue(value)
+    End Sub
+
+    ''' <summary>
+    ''' Gets the stored base value converted to the given unit.
+    ''' </summary>
+    Public Function GetValueForUnit(ByVal unit As Unit) As Object Implements IPropertyWithUnits.GetValueForUnit
+        Dim value As Double = CDbl(MyBase.GetValue())
+        If unit IsNot Nothing AndAlso BaseUnits IsNot Nothing Then
+            value = BaseUnits.ConvertValue(value, unit)
+        End If
+        Return value
+    End Function
+
+    ''' <summary>
+    ''' Stores a value given in the given unit, converted to base units.
+    ''' </summary>
+    Public Sub SetValueFromUnit(ByVal value As Object, ByVal unit As Unit) Implements IPropertyWithUnits.SetValueFromUnit
+        value = Me.ConvertValue(value, False)
+        If unit IsNot Nothing AndAlso BaseUnits IsNot Nothing Then
+            value = unit.ConvertValue(CDbl(value), BaseUnits)
+        End If
+        MyBase.SetValue(value)
     End Sub
 
     Public Overrides Sub FastSetValue(ByVal value As Object)
@@ -180,7 +202,7 @@ Public Class PropertyWithUnits(Of T)
     ''' <summary>
     ''' Defines the base unit for this movable property.
     ''' </summary>
-    Public Sub SetBaseUnits(ByVal units As Unit)
+    Public Sub SetBaseUnits(ByVal units As Unit) Implements IPropertyWithUnits.SetBaseUnits
         m_BaseUnits = units
         If FreezeUnits Then
             ' Value is read before the current units change, so the event carries the old

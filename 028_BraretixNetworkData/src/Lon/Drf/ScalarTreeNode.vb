@@ -588,6 +588,37 @@ Namespace Lon.Drf
         End Sub
 
         ''' <summary>
+        ''' Value is held in the format's Units; it is converted from them to the given unit.
+        ''' </summary>
+        Private Function GetValueForUnit(ByVal unit As Unit) As Object Implements IPropertyWithUnits.GetValueForUnit
+            If unit IsNot Nothing AndAlso Me.Units IsNot Nothing Then
+                Return Me.Units.ConvertValue(CDbl(Me.Value), unit)
+            End If
+            Return Me.Value
+        End Function
+
+        Private Sub SetValueFromUnit(ByVal value As Object, ByVal unit As Unit) Implements IPropertyWithUnits.SetValueFromUnit
+            If unit IsNot Nothing AndAlso Me.Units IsNot Nothing Then
+                value = unit.ConvertValue(CDbl(value), Me.Units)
+            End If
+            Me.Value = value
+        End Sub
+
+        ''' <summary>
+        ''' Like the BaseValue setter, stores the value without any format conversion.
+        ''' </summary>
+        Private Sub FastSetBaseValue(ByVal value As Object) Implements IPropertyWithUnits.FastSetBaseValue
+            MyBase.SetValue(value)
+        End Sub
+
+        ''' <summary>
+        ''' The units come from the type's format, as the ignored Units setter says, so this
+        ''' leaves them unchanged.
+        ''' </summary>
+        Private Sub SetBaseUnits(ByVal units As Unit) Implements IPropertyWithUnits.SetBaseUnits
+        End Sub
+
+        ''' <summary>
         ''' The getter returns the effective minimum, while the setter writes only the custom limit.
         ''' So setting -10 against a type minimum of 0 reads back as 0.
         ''' </summary>
