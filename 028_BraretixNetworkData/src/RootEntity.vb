@@ -345,6 +345,13 @@ Public MustInherit Class RootEntity
     End Function
 
     ''' <summary>
+    '''     Provides the first object found from the query path.
+    ''' </summary>
+    Public Function GetObjectFromQuery(ByVal query As String, ByVal caseSensitive As Boolean) As Object
+        Return ObjectTools.GetObjectFromQuery(Me, query, caseSensitive)
+    End Function
+
+    ''' <summary>
     '''     Provides the entity from the query path.
     ''' </summary>
     Public Function GetEntityFromQuery(ByVal query As String) As RootEntity

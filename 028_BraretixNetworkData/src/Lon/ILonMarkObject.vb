@@ -7,6 +7,17 @@ Namespace Lon
     Public Interface ILonMarkObject
         Inherits ILonObject
 
+#Region "Properties"
+        ''' <summary>
+        ''' Gets the index of the object in the device.
+        ''' </summary>
+        ReadOnly Property Index As Integer
+        ''' <summary>
+        ''' Gets the status of the object.
+        ''' </summary>
+        ReadOnly Property Status As LonMarkObjectStatus
+#End Region
+
 #Region "Methods"
         ''' <summary>
         ''' Sends a request to this object.

@@ -13,6 +13,10 @@ Namespace Lon
 #End Region
 
 #Region "Methods"
+        ''' <summary>
+        ''' Gets the first object found from this object by the query path.
+        ''' </summary>
+        Function GetObjectFromQuery(query As String, caseSensitive As Boolean) As Object
 
 #End Region
 

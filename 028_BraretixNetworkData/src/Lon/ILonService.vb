@@ -7,6 +7,17 @@ Namespace Lon
     Public Interface ILonService
         Inherits Services.IService
 
+#Region "Properties"
+        ''' <summary>
+        ''' Gets the program identifier of the device.
+        ''' </summary>
+        ReadOnly Property ProgramId As ProgramIdInfo
+        ''' <summary>
+        ''' Gets the state of the device.
+        ''' </summary>
+        ReadOnly Property State As DeviceState
+#End Region
+
 #Region "Events"
         ''' <summary>
         ''' Raised when the state of the device behind this service changes.
@@ -15,6 +26,10 @@ Namespace Lon
 #End Region
 
 #Region "Methods"
+        ''' <summary>
+        ''' Gets the first object found from the device by the query path.
+        ''' </summary>
+        Function GetObjectFromQuery(query As String, caseSensitive As Boolean) As Object
         ''' <summary>
         ''' Writes the content of a Ftp file to the current device.
         ''' </summary>

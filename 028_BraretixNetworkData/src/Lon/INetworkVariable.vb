@@ -7,6 +7,21 @@ Namespace Lon
     Public Interface INetworkVariable
         Inherits ILonDataObject
 
+#Region "Properties"
+        ''' <summary>
+        ''' Gets the type of the variable.
+        ''' </summary>
+        ReadOnly Property Type As TypeFormatInfo
+        ''' <summary>
+        ''' Gets the direction of the variable.
+        ''' </summary>
+        ReadOnly Property Direction As NetworkVariableDirection
+        ''' <summary>
+        ''' Gets the LonMark object that holds the variable.
+        ''' </summary>
+        ReadOnly Property LonMarkObject As ILonMarkObject
+#End Region
+
 #Region "Methods"
         ''' <summary>
         ''' Refreshes the type of this variable from the device.

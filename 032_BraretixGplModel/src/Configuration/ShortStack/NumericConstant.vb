@@ -267,7 +267,7 @@ Namespace Configuration.ShortStack
     <IncludeInStatistics(True)> _
     <DefaultResourceMode(ResourceMode.SingleResource Or ResourceMode.SingleIndex Or ResourceMode.SharingAllowed Or ResourceMode.InactiveAllowed Or ResourceMode.Dynamic)> _
     <ResourceConfigurationInfo("SetpointConstant")> _
-    <PointTypeId(ObjectType.SetpointConstant)> _
+    <PointTypeId(ResourceId.SetpointConstant)> _
     Public Class ShortStackSetpointConstantResource
         Inherits ShortStackResource
         Implements IControllerSpecificValue
@@ -461,7 +461,7 @@ Namespace Configuration.ShortStack
     <IncludeInStatistics(True)> _
     <DefaultResourceMode(ResourceMode.MultipleResources Or ResourceMode.MultipleIndexes Or ResourceMode.SharingAllowed Or ResourceMode.InactiveAllowed Or ResourceMode.Dynamic)> _
     <ResourceConfigurationInfo("NumericConstant")> _
-    <PointTypeId(ObjectType.NumericConstant)> _
+    <PointTypeId(ResourceId.NumericConstant)> _
     Public Class ShortStackNumericConstantResource
         Inherits ShortStackObjectConstantResource
         Implements IShortStackCommonResource
@@ -573,7 +573,7 @@ Namespace Configuration.ShortStack
     <IncludeInStatistics(True)> _
     <DefaultResourceMode(ResourceMode.MultipleResources Or ResourceMode.MultipleIndexes Or ResourceMode.SharingAllowed Or ResourceMode.InactiveAllowed Or ResourceMode.Dynamic)> _
     <ResourceConfigurationInfo("EnumConstant")> _
-    <PointTypeId(ObjectType.EnumConstant)> _
+    <PointTypeId(ResourceId.EnumConstant)> _
     Public Class ShortStackEnumConstantResource
         Inherits ShortStackObjectConstantResource
         Implements IShortStackCommonResource
@@ -669,7 +669,7 @@ Namespace Configuration.ShortStack
     <IncludeInStatistics(True)> _
     <DefaultResourceMode(ResourceMode.MultipleResources Or ResourceMode.MultipleIndexes Or ResourceMode.SharingAllowed Or ResourceMode.InactiveAllowed Or ResourceMode.Dynamic)> _
     <ResourceConfigurationInfo("BooleanConstant")> _
-    <PointTypeId(ObjectType.BooleanConstant)> _
+    <PointTypeId(ResourceId.BooleanConstant)> _
     Public Class ShortStackBooleanConstantResource
         Inherits ShortStackObjectConstantResource
         Implements IShortStackCommonResource

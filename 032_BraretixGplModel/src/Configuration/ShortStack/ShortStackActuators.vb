@@ -375,7 +375,7 @@ Namespace Configuration.ShortStack
     Private m_Type As TypeFormatInfo
 
 
-    Public Overloads Property Type As TypeFormatInfo Implements IFormattedTypeDefinitionInfo.Type
+    Public Overloads Property Type As TypeFormatInfo Implements INetworkVariableChangeableType.Type
       Get
         Return m_Type
       End Get
@@ -409,7 +409,7 @@ Namespace Configuration.ShortStack
     Private m_Format As TypeFormatInfo
 
 
-    Public Overloads Property Format As TypeFormatInfo Implements IFormattedTypeDefinitionInfo.Format
+    Public Overloads Property Format As TypeFormatInfo Implements INetworkVariableChangeableType.Format
       Get
         Return m_Format
       End Get
@@ -571,7 +571,7 @@ Namespace Configuration.ShortStack
     ''' Returns a one-element array, or Nothing when no device platform is attached. The variable's
     ''' format is changed only when its full format name differs from the resource format.
     ''' </summary>
-    Public Function GetNetworkVariables() As INetworkVariable()
+    Public Function GetNetworkVariables() As INetworkVariable() Implements INetworkVariableChangeableType.GetNetworkVariables
       If DevicePlatform Is Nothing Then
         Return Nothing
       End If
@@ -583,7 +583,7 @@ Namespace Configuration.ShortStack
       Return New INetworkVariable() {nv}
     End Function
 
-    Public Overridable Sub SetType()
+    Public Overridable Sub SetType() Implements INetworkVariableChangeableType.SetType
       If DevicePlatform Is Nothing OrElse DevicePlatform.Device Is Nothing Then
         Return
       End If

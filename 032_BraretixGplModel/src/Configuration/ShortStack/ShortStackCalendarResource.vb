@@ -294,7 +294,7 @@ Namespace Configuration.ShortStack
       MyBase.InternalConfigureDevice(platform)
     End Sub
 
-    Public Function GetNetworkVariables() As INetworkVariable()
+    Public Function GetNetworkVariables() As INetworkVariable() Implements INetworkVariableChangeableType.GetNetworkVariables
       Dim service As ILonService = DevicePlatform.Device.GetService(Of ILonService)()
 
       ' The single output variable is looked up by name under this calendar's LonMark object. The
@@ -304,7 +304,7 @@ Namespace Configuration.ShortStack
       Return New INetworkVariable() {nv}
     End Function
 
-    Public Overridable Sub SetType()
+    Public Overridable Sub SetType() Implements INetworkVariableChangeableType.SetType
       ' Without a device there is nothing to change, and the call does nothing.
       If DevicePlatform Is Nothing OrElse DevicePlatform.Device Is Nothing Then
 

@@ -82,7 +82,7 @@ Namespace Configuration.ShortStack
 
 #Region "Properties"
         ''' <since>Braretix.GplModel-1.0.0.0</since>
-        Public Property [Type] As TypeFormatInfo
+        Public Property [Type] As TypeFormatInfo Implements INetworkVariableChangeableType.Type
             Get
                 Return m_Type
             End Get
@@ -119,7 +119,7 @@ Namespace Configuration.ShortStack
         End Property
 
         ''' <since>Braretix.GplModel-1.0.0.0</since>
-        Public Property Format As TypeFormatInfo
+        Public Property Format As TypeFormatInfo Implements INetworkVariableChangeableType.Format
             Get
                 Return m_Format
             End Get
@@ -1637,7 +1637,7 @@ Namespace Configuration.ShortStack
 
 #End Region
         ''' <since>Braretix.GplModel-1.0.0.0c</since>
-        Public Overridable Sub SetType()
+        Public Overridable Sub SetType() Implements INetworkVariableChangeableType.SetType
 
             If Me.DevicePlatform Is Nothing OrElse Me.DevicePlatform.Device Is Nothing Then
                 Return

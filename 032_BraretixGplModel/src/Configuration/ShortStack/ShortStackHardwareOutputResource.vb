@@ -56,7 +56,7 @@ Namespace Configuration.ShortStack
         '''       Holds the current type to apply
         ''' </summary>
         ''' <returns></returns>
-        Public Property Type As Braretix.Network.Data.Lon.TypeFormatInfo
+        Public Property Type As Braretix.Network.Data.Lon.TypeFormatInfo Implements INetworkVariableChangeableType.Type
             Get
                 Return m_Type
             End Get
@@ -92,7 +92,7 @@ Namespace Configuration.ShortStack
         ''' <summary>
         ''' Holds the format type of this resource
         ''' </summary>
-        Public Property Format As Braretix.Network.Data.Lon.TypeFormatInfo
+        Public Property Format As Braretix.Network.Data.Lon.TypeFormatInfo Implements INetworkVariableChangeableType.Format
             Get
                 ' Format has no field of its own. Reading it returns Type, and setting it only
                 ' pushes the format to the NVs, ResourceFormat and CovIncrement.
@@ -1137,7 +1137,7 @@ Namespace Configuration.ShortStack
 
         <NonSerialized()> Private m_Manual As Boolean
 
-        Public Overridable Sub SetType()
+        Public Overridable Sub SetType() Implements INetworkVariableChangeableType.SetType
             'Don't change the type of the network variable if there is no device. (DG 579)
             If DevicePlatform Is Nothing OrElse DevicePlatform.Device Is Nothing Then
                 Return

@@ -532,7 +532,7 @@ Namespace Configuration.ShortStack
             Return CType(networkVariable, ILonDataObject).RootFieldNode.Nodes(nodeIndex).Value
         End Function
 
-        Public ReadOnly Property ValueType() As Global.Braretix.Network.Data.ModifiableValueType Implements INetworkVariableModifiableValue.ValueType
+        Public ReadOnly Property ValueType() As ModifiableValueType Implements INetworkVariableModifiableValue.ValueType
             Get
                 Return ModifiableValueType.Numeric
             End Get

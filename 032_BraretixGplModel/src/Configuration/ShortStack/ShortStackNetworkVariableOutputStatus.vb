@@ -117,7 +117,7 @@ Namespace Configuration.ShortStack
 #Region "Members"
     <NonSerialized()> _
     Private m_type As TypeFormatInfo
-    Public Property Type As TypeFormatInfo
+    Public Property Type As TypeFormatInfo Implements INetworkVariableChangeableType.Type
       Set(ByVal value As TypeFormatInfo)
         ' Only the type part of the incoming value is kept, so a value that also carries a format
         ' is reduced to its type before the comparison.
@@ -142,7 +142,7 @@ Namespace Configuration.ShortStack
 
     <NonSerialized()> _
     Private m_format As TypeFormatInfo
-    Public Overridable Property Format As TypeFormatInfo
+    Public Overridable Property Format As TypeFormatInfo Implements INetworkVariableChangeableType.Format
       Set(ByVal value As TypeFormatInfo)
         If (Not Object.Equals(value, m_format)) Then
           Dim e As New PropertyChangedEventArgs(Me, "Format", m_format, value)
@@ -267,7 +267,7 @@ Namespace Configuration.ShortStack
     ''' <summary>
     ''' Always False; a value that is set is ignored.
     ''' </summary>
-    Public Property ManualNetworkName() As Boolean
+    Public Property ManualNetworkName() As Boolean Implements INetworkVariableChangeableName.ManualNetworkName
       Set(ByVal value As Boolean)
       End Set
       Get
@@ -275,7 +275,7 @@ Namespace Configuration.ShortStack
       End Get
     End Property
 
-    Public Sub WriteNetworkVariableNames(ByVal sync As Boolean)
+    Public Sub WriteNetworkVariableNames(ByVal sync As Boolean) Implements INetworkVariableChangeableName.WriteNetworkVariableNames
       If Me.Project Is Nothing OrElse Me.Project.ChangingDevicePlatform Then
         Return
       End If

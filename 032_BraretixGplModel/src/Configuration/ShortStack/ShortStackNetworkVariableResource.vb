@@ -53,7 +53,7 @@ Namespace Configuration.ShortStack
 
         Public MustOverride ReadOnly Property LmoName As String
 
-        Public Property Type As TypeFormatInfo
+        Public Property Type As TypeFormatInfo Implements INetworkVariableChangeableType.Type
             Get
                 Return m_Type
             End Get
@@ -91,7 +91,7 @@ Namespace Configuration.ShortStack
             End Set
         End Property
 
-        Public Overridable Property Format As TypeFormatInfo
+        Public Overridable Property Format As TypeFormatInfo Implements INetworkVariableChangeableType.Format
             Get
                 Return m_Format
             End Get
@@ -265,7 +265,7 @@ Namespace Configuration.ShortStack
         ''' Gets the network variable
         ''' </summary>
         ''' <returns></returns>
-        Public Function GetNetworkVariables() As INetworkVariable() Implements INetworkVariableChangeable.GetNetworkVariables
+        Public Function GetNetworkVariables() As INetworkVariable() Implements INetworkVariableChangeableType.GetNetworkVariables
             ' Returns Nothing rather than an array when there is no platform, so callers indexing
             ' (0) need DevicePlatform to be set.
             If DevicePlatform Is Nothing Then Return Nothing
@@ -484,7 +484,7 @@ Namespace Configuration.ShortStack
             Return name.Trim
         End Function
 
-        Public Sub SetNvName(ByVal name As String) Implements INetworkVariableChangeableName.SetNvName
+        Public Sub SetNvName(ByVal name As String)
             Dim dName = GetConditionalName(VariableName.Substring(0, 3), VariableName)
             ' The computed name wins over the argument, so the caller's name is used only when
             ' ManualNetworkName is set.

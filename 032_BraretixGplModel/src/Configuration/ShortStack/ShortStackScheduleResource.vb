@@ -16,7 +16,7 @@ Namespace Configuration.ShortStack
     ''' time the binary property is written or the configuration is validated. Its type governs both
     ''' the input and output network variables.
     ''' </summary>
-    <Serializable, System.ComponentModel.Description("Schedule"), IncludeInStatistics, _
+    <Serializable, System.ComponentModel.Description("Schedule"), IncludeInStatistics(True), _
     DefaultResourceMode(ResourceMode.MultipleIndexes Or ResourceMode.SharingAllowed Or ResourceMode.InactiveAllowed Or ResourceMode.Dynamic Or ResourceMode.MultipleResources)> _
     <ResourceConfigurationInfo("Schedule")> _
     <ResourceBlockInfo(GetType(Shapes.Blocks.ShortStack.ShortStackCalendar))> _
@@ -124,7 +124,7 @@ Namespace Configuration.ShortStack
         End Property
 
 
-        Public Overloads Property Format As TypeFormatInfo
+        Public Overloads Property Format As TypeFormatInfo Implements INetworkVariableChangeableType.Format
             Get
                 Return m_Format
             End Get
@@ -266,7 +266,7 @@ Namespace Configuration.ShortStack
             MyBase.InternalConfigureDevice(platform)
         End Sub
 
-        Public Function GetNetworkVariables() As INetworkVariable()
+        Public Function GetNetworkVariables() As INetworkVariable() Implements INetworkVariableChangeableType.GetNetworkVariables
             ' The order is output then input. Without a platform both entries are Nothing.
             Return {GetNetworkVariableOutput(), GetNetworkVariableInput()}
         End Function
@@ -281,7 +281,7 @@ Namespace Configuration.ShortStack
             Return DevicePlatform.Device.GetService(Of ILonService)().LonMarkObjects.Item(LmoName).GetObjectFromQuery("NetworkVariables:ProgrammaticName=" & InputVariableName)
         End Function
 
-        Public Overridable Sub SetType()
+        Public Overridable Sub SetType() Implements INetworkVariableChangeableType.SetType
             If DevicePlatform Is Nothing OrElse DevicePlatform.Device Is Nothing Then Exit Sub
             Dim variables = Me.GetNetworkVariables()
             ' Nothing changes unless the server supports changing NV types or the device is

@@ -5,7 +5,7 @@ Namespace Configuration.ShortStack
     ''' Timer resource. Persist is carried out by a linked PersistentValueResource owned by the
     ''' timer, not by a value in the binary stream.
     ''' </summary>
-    <Serializable, System.ComponentModel.Description("Timer"), IncludeInStatistics, _
+    <Serializable, System.ComponentModel.Description("Timer"), IncludeInStatistics(True), _
     DefaultResourceMode(ResourceMode.MultipleIndexes Or ResourceMode.SharingAllowed Or ResourceMode.InactiveAllowed Or ResourceMode.Dynamic Or ResourceMode.MultipleResources)> _
     <Common.ResourceConfigurationInfo("Timer")>
     Public Class ShortStackTimerResource

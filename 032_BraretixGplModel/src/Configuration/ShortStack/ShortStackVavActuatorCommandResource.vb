@@ -16,7 +16,7 @@ Namespace Configuration.ShortStack
     <Serializable()> <DefaultResourceMode(ResourceMode.SharingAllowed Or ResourceMode.InactiveAllowed), ComponentModel.Description("VAV Actuator Command")>
     Public Class ShortStackVavActuatorCommandResource
         Inherits ShortStackResource
-        Implements INetworkVariableModifiableValue, IPresentValueHolder
+        Implements INetworkVariableModifiableValue, IPresentValueHolder, IExplicitNetworkObjectFunction, IUnitHolder
 #Region "Attributes"
         ''' <summary>
         ''' Excluded from default serialization but written explicitly in GetObjectData and read

@@ -62,7 +62,7 @@ Namespace Configuration.ShortStack
             End Get
         End Property
 
-        Public ReadOnly Property LearnedData As Byte() Implements IEnOceanDeviceLearnManager.LearnedData
+        Public ReadOnly Property LearnedData As Byte()
             Get
                 Return Me.m_LearnedData
             End Get

@@ -204,7 +204,7 @@ Namespace Configuration.ShortStack.ViewModel
             End Select
         End Sub
 
-        Protected Overrides Sub OnModelResourcePropertyChanged(ByVal sender As Object, ByVal e As PropertyChangedEventArgs)
+        Protected Overrides Sub OnModelResourcePropertyChanged(ByVal sender As Object, ByVal e As ComponentModel.PropertyChangedEventArgs)
             MyBase.OnModelResourcePropertyChanged(sender, e)
             If e.PropertyName = "Name" Then
                 ' Only when no hardware output relation exists, re-raise Name on the two selected

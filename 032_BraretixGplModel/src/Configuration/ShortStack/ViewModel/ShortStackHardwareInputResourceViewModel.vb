@@ -582,7 +582,7 @@ Namespace Configuration.ShortStack.ViewModel
         End Sub
 
 
-        Protected Overrides Sub OnModelResourcePropertyChanged(ByVal sender As Object, ByVal e As PropertyChangedEventArgs)
+        Protected Overrides Sub OnModelResourcePropertyChanged(ByVal sender As Object, ByVal e As ComponentModel.PropertyChangedEventArgs)
             MyBase.OnModelResourcePropertyChanged(sender, e)
 
             Select Case True

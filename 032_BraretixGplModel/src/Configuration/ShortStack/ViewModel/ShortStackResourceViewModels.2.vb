@@ -205,7 +205,7 @@ Namespace Configuration.ShortStack.ViewModel
             NotifyPropertyValueChanged(SmartVueInputObjects, Nothing)
         End Sub
 
-        Protected Overrides Sub OnModelResourcePropertyChanged(sender As Object, e As PropertyChangedEventArgs)
+        Protected Overrides Sub OnModelResourcePropertyChanged(sender As Object, e As ComponentModel.PropertyChangedEventArgs)
             MyBase.OnModelResourcePropertyChanged(sender, e)
 
             ' The set of supported inputs is queried again whenever the model type changes.
@@ -355,7 +355,7 @@ Namespace Configuration.ShortStack.ViewModel
             modelProp.FastSetValue(viewProp.Value)
         End Sub
 
-        Protected Overrides Sub OnModelResourcePropertyChanged(sender As Object, e As PropertyChangedEventArgs)
+        Protected Overrides Sub OnModelResourcePropertyChanged(sender As Object, e As ComponentModel.PropertyChangedEventArgs)
             MyBase.OnModelResourcePropertyChanged(sender, e)
 
             ' A format change switches between the three-field event layout and the single
@@ -481,7 +481,7 @@ Namespace Configuration.ShortStack.ViewModel
             modelProp.FastSetValue(viewProp.Value)
         End Sub
 
-        Protected Overrides Sub OnModelResourcePropertyChanged(sender As Object, e As PropertyChangedEventArgs)
+        Protected Overrides Sub OnModelResourcePropertyChanged(sender As Object, e As ComponentModel.PropertyChangedEventArgs)
             MyBase.OnModelResourcePropertyChanged(sender, e)
 
             ' A format change swaps the property layout, so everything is rebuilt.
