@@ -16,7 +16,7 @@ Namespace Lon
         ''' <summary>
         ''' Gets the first object found from this object by the query path.
         ''' </summary>
-        Function GetObjectFromQuery(query As String, caseSensitive As Boolean) As Object
+        Function GetObjectFromQuery(query As String, caseSensitive As Boolean) As INetworkObject
 
 #End Region
 

@@ -29,7 +29,7 @@ Namespace Lon
         ''' <summary>
         ''' Gets the first object found from the device by the query path.
         ''' </summary>
-        Function GetObjectFromQuery(query As String, caseSensitive As Boolean) As Object
+        Function GetObjectFromQuery(query As String, caseSensitive As Boolean) As INetworkObject
         ''' <summary>
         ''' Writes the content of a Ftp file to the current device.
         ''' </summary>

@@ -98,7 +98,7 @@ Namespace Configuration.NeuronChip
                     ' read. It therefore lands in the sent bytes and also stays changed in the
                     ' project.
                     If CType(CType(foundOutputConfig.ComInputConfig, ConfigurationProperty).RootFieldNode.Nodes(1), EnumTreeNode).NumericValue = 1 Or CType(CType(foundOutputConfig.ComInputConfig, ConfigurationProperty).RootFieldNode.Nodes(1), EnumTreeNode).NumericValue = 2 Then
-                        If resourceManager.Project.MeasurementSystem = MeasurementSystem.Imperial Then
+                        If resourceManager.Project.MeasurementSystem = MeasurementSystem.US Then
                             CType(foundOutputConfig.ComInputConfig, ConfigurationProperty).RootFieldNode.Nodes(7).Value = 1
                         Else
                             CType(foundOutputConfig.ComInputConfig, ConfigurationProperty).RootFieldNode.Nodes(7).Value = 0
@@ -123,7 +123,7 @@ Namespace Configuration.NeuronChip
                 Next
                 If foundInputConfig IsNot Nothing Then
                     If CType(CType(foundInputConfig.ComInputConfig, ConfigurationProperty).RootFieldNode.Nodes(1), EnumTreeNode).NumericValue = 1 Or CType(CType(foundInputConfig.ComInputConfig, ConfigurationProperty).RootFieldNode.Nodes(1), EnumTreeNode).NumericValue = 2 Then
-                        If resourceManager.Project.MeasurementSystem = MeasurementSystem.Imperial Then
+                        If resourceManager.Project.MeasurementSystem = MeasurementSystem.US Then
                             CType(foundInputConfig.ComInputConfig, ConfigurationProperty).RootFieldNode.Nodes(7).Value = 1
                         Else
                             CType(foundInputConfig.ComInputConfig, ConfigurationProperty).RootFieldNode.Nodes(7).Value = 0

@@ -154,7 +154,7 @@ Namespace Configuration.NeuronChip
             ' The format is reset to the project's SI or US default only when the device type
             ' differs from the stored one. Otherwise the bound variable keeps its current format.
             If Me.NvType <> bound.Type Then
-                If Me.ResourceManager.Project.MeasurementSystem = Network.Data.MeasurementSystem.SI Then
+                If Me.ResourceManager.Project.MeasurementSystem = Network.Data.MeasurementSystem.Metric Then
                     CType(bound, Network.Data.Lon.LonDataObject).Format.ChangeToDefaultSI()
                 Else
                     CType(bound, Network.Data.Lon.LonDataObject).Format.ChangeToDefaultUS()
@@ -306,7 +306,7 @@ Namespace Configuration.NeuronChip
             Dim bound As Network.Data.Lon.INetworkVariable = CType(Me.DevicePlatform, Platforms.NeuronChip.NeuronChipPlatform).GetNetworkVariable(Me.Index)
             ' Unlike RefreshTypeFromVariable, this resets the bound format to the
             ' measurement-system default whatever the current type is.
-            If Me.ResourceManager.Project.MeasurementSystem = Network.Data.MeasurementSystem.SI Then CType(bound, Network.Data.Lon.LonDataObject).Format.ChangeToDefaultSI() Else CType(bound, Network.Data.Lon.LonDataObject).Format.ChangeToDefaultUS()
+            If Me.ResourceManager.Project.MeasurementSystem = Network.Data.MeasurementSystem.Metric Then CType(bound, Network.Data.Lon.LonDataObject).Format.ChangeToDefaultSI() Else CType(bound, Network.Data.Lon.LonDataObject).Format.ChangeToDefaultUS()
             CType(bound, Network.Data.Lon.LonDataObject).ChangeFormat(CType(bound, Network.Data.Lon.LonDataObject).Format)
             Me.NvType = bound.Type
             Me.Format = CType(bound, Network.Data.Lon.LonDataObject).Format

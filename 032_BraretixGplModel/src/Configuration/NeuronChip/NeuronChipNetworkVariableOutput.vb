@@ -166,7 +166,7 @@ Namespace Configuration.NeuronChip
             ' The format is reset to the project's SI or US default only when the type changed; an
             ' unchanged type keeps the current format.
             If NvType <> nvo.Type Then
-                If Me.ResourceManager.Project.MeasurementSystem = MeasurementSystem.SI Then
+                If Me.ResourceManager.Project.MeasurementSystem = MeasurementSystem.Metric Then
                     nvo.Format.ChangeToDefaultSI()
                 Else
                     nvo.Format.ChangeToDefaultUS()
@@ -337,7 +337,7 @@ Namespace Configuration.NeuronChip
         Public Sub SetResourceFormat() Implements INetworkVariableChangeableType.SetResourceFormat
             Dim nvo As INetworkVariable = CType(DevicePlatform, NeuronChipPlatform).GetNetworkVariable(Index, True)
 
-            If Me.ResourceManager.Project.MeasurementSystem = MeasurementSystem.SI Then
+            If Me.ResourceManager.Project.MeasurementSystem = MeasurementSystem.Metric Then
                 nvo.Format.ChangeToDefaultSI()
             Else
                 nvo.Format.ChangeToDefaultUS()

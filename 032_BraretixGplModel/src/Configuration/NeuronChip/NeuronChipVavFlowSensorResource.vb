@@ -316,7 +316,7 @@ Namespace Configuration.NeuronChip
             If useProjectMeasurementSystem Then
                 ' The Format setter also sets m_FlowUnit, so the flow unit follows the project
                 ' system. Any system other than SI gives CFM. M3H is never picked here.
-                If ResourceManager.Project.MeasurementSystem = MeasurementSystem.SI Then
+                If ResourceManager.Project.MeasurementSystem = MeasurementSystem.Metric Then
                     Format = New TypeFormatInfo("SNVT_flow#SI")
                 Else
                     Format = New TypeFormatInfo("SNVT_flow#US")

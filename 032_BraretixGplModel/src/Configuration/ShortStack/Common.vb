@@ -162,7 +162,7 @@ Namespace Configuration.ShortStack
         Case Common.SmartVueInputType.SpaceTemp
           ' The unit follows the project's measurement system: Fahrenheit for Imperial, Celsius
           ' otherwise.
-          If Resource.Value.Project.MeasurementSystem = Network.Data.MeasurementSystem.Imperial Then
+          If Resource.Value.Project.MeasurementSystem = Network.Data.MeasurementSystem.US Then
             Return New Shapes.Blocks.EngineeringUnitsFormat(Network.Data.Units.EngineeringUnits.DegreesF)
           Else
             Return New Shapes.Blocks.EngineeringUnitsFormat(Network.Data.Units.EngineeringUnits.DegreesC)

@@ -812,7 +812,7 @@ Namespace Configuration.ShortStack
 
             ' The measurement system of an explicit NV format wins over the project's, and SI is
             ' used when neither is available.
-            Dim measurementSystem As MeasurementSystem = MeasurementSystem.SI
+            Dim measurementSystem As MeasurementSystem = MeasurementSystem.Metric
             If Me.Format IsNot Nothing AndAlso Not String.IsNullOrEmpty(Me.Format.FormatSpecification) Then
                 measurementSystem = Me.Format.ConversionInfo.MeasurementSystem
             ElseIf Me.Project IsNot Nothing Then
@@ -1700,7 +1700,7 @@ Namespace Configuration.ShortStack
 
             If Me.Format IsNot Nothing Then
                 Dim fmt As TypeFormatInfo = Me.Format.Clone()
-                If newSystem = MeasurementSystem.SI Then
+                If newSystem = MeasurementSystem.Metric Then
                     fmt.ChangeToDefaultSI()
                 Else
                     fmt.ChangeToDefaultUS()
@@ -1720,7 +1720,7 @@ Namespace Configuration.ShortStack
 
         ''' <since>Braretix.GplModel-1.2.1</since>
         Private Sub AssignResourceFormat()
-            Dim measurementSystem As MeasurementSystem = MeasurementSystem.SI
+            Dim measurementSystem As MeasurementSystem = MeasurementSystem.Metric
             If Me.Project IsNot Nothing Then measurementSystem = Me.Project.MeasurementSystem
 
             Select Case SignalInterpretation.Value
@@ -1733,13 +1733,13 @@ Namespace Configuration.ShortStack
                 Case InputSignalInterpretation.SetpointOffset
                     ' The setpoint offset is a shift, so US projects use delta Fahrenheit. A
                     ' thermistor reads an absolute temperature and uses plain Fahrenheit.
-                    If measurementSystem = MeasurementSystem.SI Then
+                    If measurementSystem = MeasurementSystem.Metric Then
                         Me.ResourceFormat = New EngineeringUnitsFormat(EngineeringUnits.Degrees_Celsius)
                     Else
                         Me.ResourceFormat = New EngineeringUnitsFormat(EngineeringUnits.Delta_Degrees_Fahrenheit)
                     End If
                 Case InputSignalInterpretation.Thermistor
-                    If measurementSystem = MeasurementSystem.SI Then
+                    If measurementSystem = MeasurementSystem.Metric Then
                         Me.ResourceFormat = New EngineeringUnitsFormat(EngineeringUnits.Degrees_Celsius)
                     Else
                         Me.ResourceFormat = New EngineeringUnitsFormat(EngineeringUnits.Degrees_Fahrenheit)

@@ -323,10 +323,10 @@ Namespace Configuration.ShortStack
 
         Private Sub UpdateMeasurementSystemOptions(newSystem As MeasurementSystem)
             ' Bit 0 is True only for Imperial. Each field is saved right after it is changed.
-            SensorOptions.Value(0).Value = (newSystem = MeasurementSystem.Imperial)
+            SensorOptions.Value(0).Value = (newSystem = MeasurementSystem.US)
             SensorOptions.Save()
 
-            RemoteOptions.Value(0).Value = (newSystem = MeasurementSystem.Imperial)
+            RemoteOptions.Value(0).Value = (newSystem = MeasurementSystem.US)
             RemoteOptions.Save()
         End Sub
 

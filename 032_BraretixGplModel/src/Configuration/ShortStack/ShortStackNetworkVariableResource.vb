@@ -249,7 +249,7 @@ Namespace Configuration.ShortStack
             m_Format = m_Type.Clone
 
             'use default system
-            If Project IsNot Nothing AndAlso Project.MeasurementSystem = MeasurementSystem.SI Then
+            If Project IsNot Nothing AndAlso Project.MeasurementSystem = MeasurementSystem.Metric Then
                 m_Format.ChangeToDefaultSI()
             Else
                 m_Format.ChangeToDefaultUS()
@@ -334,7 +334,7 @@ Namespace Configuration.ShortStack
 
             If Format IsNot Nothing Then
                 Dim newFormat = Format.Clone()
-                If newSystem = MeasurementSystem.SI Then
+                If newSystem = MeasurementSystem.Metric Then
                     newFormat.ChangeToDefaultSI()
                 Else
                     newFormat.ChangeToDefaultUS()
@@ -595,13 +595,13 @@ Namespace Configuration.ShortStack
         ''' </summary>
         Private ReadOnly Property IResourceWithUnits_BaseUnits As Units.Unit Implements IResourceWithUnits.BaseUnits
             Get
-                Return GetNetworkVariableUnit(MeasurementSystem.SI)
+                Return GetNetworkVariableUnit(MeasurementSystem.Metric)
             End Get
         End Property
 
         Private ReadOnly Property IResourceWithUnits_SIUnits As Units.Unit Implements IResourceWithUnits.SIUnits
             Get
-                Return GetNetworkVariableUnit(MeasurementSystem.SI)
+                Return GetNetworkVariableUnit(MeasurementSystem.Metric)
             End Get
         End Property
 
@@ -618,7 +618,7 @@ Namespace Configuration.ShortStack
                 Dim system = Project.MeasurementSystem
 
                 'Get unit based on network var
-                Dim unit = GetNetworkVariableUnit(MeasurementSystem.SI, Format)
+                Dim unit = GetNetworkVariableUnit(MeasurementSystem.Metric, Format)
                 If unit IsNot Nothing AndAlso Format IsNot Nothing Then
                     system = Format.ConversionInfo.MeasurementSystem
 
@@ -648,7 +648,7 @@ Namespace Configuration.ShortStack
             ' The clone keeps the stored Format unchanged while converting to the targeted system.
             If fromNvFormat.ConversionInfo.MeasurementSystem <> targetedSystem Then
                 fromNvFormat = fromNvFormat.Clone()
-                If targetedSystem = MeasurementSystem.SI Then
+                If targetedSystem = MeasurementSystem.Metric Then
                     fromNvFormat.ChangeToDefaultSI()
                 Else
                     fromNvFormat.ChangeToDefaultUS()

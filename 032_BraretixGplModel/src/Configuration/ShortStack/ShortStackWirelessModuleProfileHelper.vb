@@ -52,7 +52,7 @@ Namespace Configuration.ShortStack
 
             ' The base unit is the SI or US base of the profile unit's group, chosen by the
             ' project's measurement system.
-            If resource.ResourceManager.Project.MeasurementSystem = MeasurementSystem.SI Then
+            If resource.ResourceManager.Project.MeasurementSystem = MeasurementSystem.Metric Then
               baseUnit = UnitsManager.GetUnit(
                                                [Enum].Parse(
                                                              GetType(EngineeringUnits),

@@ -128,7 +128,7 @@ Public Class NeuronChipResourceWriter
 
         ' Any measurement system other than SI gets the US defaults.
         If resourceFormat.AutoSelect Then
-            If Project.MeasurementSystem = Network.Data.MeasurementSystem.SI Then
+            If Project.MeasurementSystem = Network.Data.MeasurementSystem.Metric Then
                 FormatInfo.ChangeToDefaultSI()
             Else
                 FormatInfo.ChangeToDefaultUS()

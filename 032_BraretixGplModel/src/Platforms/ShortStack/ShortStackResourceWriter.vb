@@ -91,7 +91,7 @@ Namespace Platforms.ShortStack
             Writer.WriteAttributeString("type", "LonFormat")
             If resourceFormat.AutoSelect Then
                 ' Any measurement system other than SI gets the US defaults.
-                If (Project.MeasurementSystem = MeasurementSystem.SI) Then
+                If (Project.MeasurementSystem = MeasurementSystem.Metric) Then
                     format.ChangeToDefaultSI()
                 Else
                     format.ChangeToDefaultUS()

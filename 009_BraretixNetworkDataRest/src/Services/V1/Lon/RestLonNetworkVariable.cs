@@ -31,6 +31,10 @@ namespace Braretix.Network.Data.Rest.Services.V1.Lon
 
         public override TypeFormatInfo Format => m_Format ?? m_DefaultFormat;
 
+        public TypeFormatInfo Type => Format?.Type;
+
+        public NetworkVariableDirection Direction => m_Direction;
+
         public override TreeNodeBase RootFieldNode {
             get {
                 if (m_RootField == null) {

@@ -107,7 +107,7 @@ Namespace Configuration.ShortStack.ViewModel
                 If info.BaseUnitId <> info.UnitId Then
                     Dim baseUnit As Unit = UnitsManager.GetUnit(System.Enum.Parse(GetType(EngineeringUnits), CStr(info.BaseUnitId)))
                     Dim unit As Unit
-                    If measurementSystem = MeasurementSystem.SI Then
+                    If measurementSystem = MeasurementSystem.Metric Then
                         unit = UnitsManager.GetUnit(System.Enum.Parse(GetType(EngineeringUnits), CStr(info.UnitId))).Group.BaseSiUnit
                     Else
                         unit = UnitsManager.GetUnit(System.Enum.Parse(GetType(EngineeringUnits), CStr(info.UnitId))).Group.BaseUsUnit

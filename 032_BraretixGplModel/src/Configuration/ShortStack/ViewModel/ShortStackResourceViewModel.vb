@@ -211,7 +211,7 @@ Public Class ShortStackResourceViewModel
         Next
 
         If MaxReceiveTimeProperty IsNot Nothing Then
-            Dim maxReceiveTimeViewProperty As New PropertyWithUnits(Of Double)(Me, MaxReceiveTimeProperty.Name, UnitsManager.GetUnit(EngineeringUnits.Sec))
+            Dim maxReceiveTimeViewProperty As New PropertyWithUnits(Of Double)(Me, MaxReceiveTimeProperty.Name, UnitsManager.GetUnit(EngineeringUnits.Seconds))
 
             AddViewModelPropertyWithReference(MaxReceiveTimeProperty, maxReceiveTimeViewProperty,
                                                   New Attribute() {
@@ -248,7 +248,7 @@ Public Class ShortStackResourceViewModel
 
 
         If MinSendTimeProperty IsNot Nothing Then
-            Dim minSendTimeViewProperty As New PropertyWithUnits(Of Double)(Me, MinSendTimeProperty.Name, UnitsManager.GetUnit(EngineeringUnits.Sec))
+            Dim minSendTimeViewProperty As New PropertyWithUnits(Of Double)(Me, MinSendTimeProperty.Name, UnitsManager.GetUnit(EngineeringUnits.Seconds))
             AddViewModelPropertyWithReference(MinSendTimeProperty, minSendTimeViewProperty,
                                                   New Attribute() {
                                                     New CategoryAttribute($"LonWorks Properties - {nv.ProgrammaticName}"),
@@ -259,7 +259,7 @@ Public Class ShortStackResourceViewModel
         End If
 
         If CovPeriod IsNot Nothing Then
-            Dim covPeriodViewProperty As New PropertyWithUnits(Of Double)(Me, CovPeriod.Name, UnitsManager.GetUnit(EngineeringUnits.Sec))
+            Dim covPeriodViewProperty As New PropertyWithUnits(Of Double)(Me, CovPeriod.Name, UnitsManager.GetUnit(EngineeringUnits.Seconds))
             AddViewModelPropertyWithReference(CovPeriod, covPeriodViewProperty,
                                               New Attribute() {New CategoryAttribute($"LonWorks Properties - {nv.ProgrammaticName}"),
                                               New DisplayNameAttribute($"COV max send time"),

@@ -212,7 +212,7 @@ Namespace Configuration.ShortStack.ViewModel
             Dim siUnit As Units.Unit
 
             'Get the range
-            If ViewModelManager.Project.MeasurementSystem = MeasurementSystem.SI Then
+            If ViewModelManager.Project.MeasurementSystem = MeasurementSystem.Metric Then
                 siUnit = UnitsManager.GetUnit([Enum].Parse(GetType(EngineeringUnits), propertyInfo.UnitId)).Group.BaseSiUnit
             Else
                 siUnit = UnitsManager.GetUnit([Enum].Parse(GetType(EngineeringUnits), propertyInfo.UnitId)).Group.BaseUsUnit
