@@ -53,7 +53,7 @@ Namespace Configuration.ShortStack
 
         Public MustOverride ReadOnly Property LmoName As String
 
-        Public Property Type As TypeFormatInfo
+        Public Property Type As TypeFormatInfo Implements INetworkVariableChangeableType.Type
             Get
                 Return m_Type
             End Get
@@ -91,7 +91,7 @@ Namespace Configuration.ShortStack
             End Set
         End Property
 
-        Public Overridable Property Format As TypeFormatInfo
+        Public Overridable Property Format As TypeFormatInfo Implements INetworkVariableChangeableType.Format
             Get
                 Return m_Format
             End Get
@@ -249,7 +249,7 @@ Namespace Configuration.ShortStack
             m_Format = m_Type.Clone
 
             'use default system
-            If Project IsNot Nothing AndAlso Project.MeasurementSystem = MeasurementSystem.SI Then
+            If Project IsNot Nothing AndAlso Project.MeasurementSystem = MeasurementSystem.Metric Then
                 m_Format.ChangeToDefaultSI()
             Else
                 m_Format.ChangeToDefaultUS()
@@ -265,7 +265,7 @@ Namespace Configuration.ShortStack
         ''' Gets the network variable
         ''' </summary>
         ''' <returns></returns>
-        Public Function GetNetworkVariables() As INetworkVariable() Implements INetworkVariableChangeable.GetNetworkVariables
+        Public Function GetNetworkVariables() As INetworkVariable() Implements INetworkVariableChangeableType.GetNetworkVariables
             ' Returns Nothing rather than an array when there is no platform, so callers indexing
             ' (0) need DevicePlatform to be set.
             If DevicePlatform Is Nothing Then Return Nothing
@@ -334,7 +334,7 @@ Namespace Configuration.ShortStack
 
             If Format IsNot Nothing Then
                 Dim newFormat = Format.Clone()
-                If newSystem = MeasurementSystem.SI Then
+                If newSystem = MeasurementSystem.Metric Then
                     newFormat.ChangeToDefaultSI()
                 Else
                     newFormat.ChangeToDefaultUS()
@@ -484,7 +484,7 @@ Namespace Configuration.ShortStack
             Return name.Trim
         End Function
 
-        Public Sub SetNvName(ByVal name As String) Implements INetworkVariableChangeableName.SetNvName
+        Public Sub SetNvName(ByVal name As String)
             Dim dName = GetConditionalName(VariableName.Substring(0, 3), VariableName)
             ' The computed name wins over the argument, so the caller's name is used only when
             ' ManualNetworkName is set.
@@ -595,13 +595,13 @@ Namespace Configuration.ShortStack
         ''' </summary>
         Private ReadOnly Property IResourceWithUnits_BaseUnits As Units.Unit Implements IResourceWithUnits.BaseUnits
             Get
-                Return GetNetworkVariableUnit(MeasurementSystem.SI)
+                Return GetNetworkVariableUnit(MeasurementSystem.Metric)
             End Get
         End Property
 
         Private ReadOnly Property IResourceWithUnits_SIUnits As Units.Unit Implements IResourceWithUnits.SIUnits
             Get
-                Return GetNetworkVariableUnit(MeasurementSystem.SI)
+                Return GetNetworkVariableUnit(MeasurementSystem.Metric)
             End Get
         End Property
 
@@ -618,7 +618,7 @@ Namespace Configuration.ShortStack
                 Dim system = Project.MeasurementSystem
 
                 'Get unit based on network var
-                Dim unit = GetNetworkVariableUnit(MeasurementSystem.SI, Format)
+                Dim unit = GetNetworkVariableUnit(MeasurementSystem.Metric, Format)
                 If unit IsNot Nothing AndAlso Format IsNot Nothing Then
                     system = Format.ConversionInfo.MeasurementSystem
 
@@ -648,7 +648,7 @@ Namespace Configuration.ShortStack
             ' The clone keeps the stored Format unchanged while converting to the targeted system.
             If fromNvFormat.ConversionInfo.MeasurementSystem <> targetedSystem Then
                 fromNvFormat = fromNvFormat.Clone()
-                If targetedSystem = MeasurementSystem.SI Then
+                If targetedSystem = MeasurementSystem.Metric Then
                     fromNvFormat.ChangeToDefaultSI()
                 Else
                     fromNvFormat.ChangeToDefaultUS()
