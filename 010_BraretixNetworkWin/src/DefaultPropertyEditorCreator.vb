@@ -44,7 +44,7 @@ Public Class DefaultPropertyEditorCreator : Implements IProperyEditorCreator
                 Dim propertyWithUnit = CType(prop, IPropertyWithUnits)
                 ' Missing units or NoUnits still shows the units area, as VisibleNoUnits.
                 ' Units are hidden only when the property lacks the units interface.
-                propertyEditor.UnitsDisplayMode = If(propertyWithUnit.Units Is Nothing OrElse propertyWithUnit.Units.Id = Units.EngineeringUnits.NoUnits, UnitsDisplayMode.VisibleNoUnits, UnitsDisplayMode.VisibleWithUnits)
+                propertyEditor.UnitsDisplayMode = If(propertyWithUnit.Units Is Nothing OrElse propertyWithUnit.Units.Id = Units.EngineeringUnits.NoUnits, UnitsDisplayMode.ShortName, UnitsDisplayMode.ShortName)
             Else
                 propertyEditor.UnitsDisplayMode = UnitsDisplayMode.Hidden
             End If

@@ -553,13 +553,13 @@ Public Class BitFieldEditor
         ' The True actions follow the On state and the False actions follow its inverse. Nothing
         ' happens unless ControlListEnabled is set.
         Select Case ctl.ControlAction
-            Case CheckBoxControlAction.SetEnabledTrue
+            Case CheckBoxControlAction.EnabledWhenChecked
                 ctl.ControlItem.Enabled = Me.Checked
-            Case CheckBoxControlAction.SetEnabledFalse
+            Case CheckBoxControlAction.EnabledWhenUnhecked
                 ctl.ControlItem.Enabled = Not Me.Checked
-            Case CheckBoxControlAction.SetVisibleTrue
+            Case CheckBoxControlAction.VisibleWhenChecked
                 ctl.ControlItem.Visible = Me.Checked
-            Case CheckBoxControlAction.SetVisibleFalse
+            Case CheckBoxControlAction.VisibleWhenUnchecked
                 ctl.ControlItem.Visible = Not Me.Checked
         End Select
 

@@ -173,7 +173,7 @@ Public Class ChangeType
             ' With no object server, or a server that supports type distribution, every type file
             ' is offered. Otherwise only standard-scope files are offered. This requires
             ' m_NetworkVariable to be set.
-            If m_NetworkVariable.ObjectServer Is Nothing Or (Not (m_NetworkVariable.ObjectServer Is Nothing) AndAlso DirectCast(m_NetworkVariable.ObjectServer, LonObjectServer).IsFeatureSupported(ServerFeature.NetworkVariableTypeDistribution)) Then
+            If m_NetworkVariable.ObjectServer Is Nothing Or (Not (m_NetworkVariable.ObjectServer Is Nothing) AndAlso DirectCast(m_NetworkVariable.ObjectServer, LonObjectServer).IsFeatureSupported(ServerFeature.NetworkVariableChangeNonStandardType)) Then
                 For Each file As TypeFile In typesInServer
                     ComboBoxTypeFile.Items.Add(file)
                 Next
@@ -216,7 +216,7 @@ Public Class ChangeType
                 If CheckBoxTypeMatchingLength.Checked = False Then
                     ' Unfiltered, the list shows every type from length 1 up to the variable's
                     ' MaxLength.
-                    allTypes = theTypeFile.Types(TypeTreeSource.TypeValue).GetTypes(1, MaxLength)
+                    allTypes = theTypeFile.Types(TypeTreeSource.NetworkVariable).GetTypes(1, MaxLength)
                 Else
                     Dim thatLength As Integer = MaxLength
                     If Not (CurrentType Is Nothing) AndAlso Not String.IsNullOrEmpty(CurrentType.TypeName) Then
@@ -226,7 +226,7 @@ Public Class ChangeType
                         thatLength = CurrentType.TypeRootNode.NodeInfo.Size
                     End If
 
-                    allTypes = theTypeFile.Types(TypeTreeSource.TypeValue).GetTypes(thatLength, thatLength)
+                    allTypes = theTypeFile.Types(TypeTreeSource.NetworkVariable).GetTypes(thatLength, thatLength)
                 End If
 
                 For Each typeNode As TreeNodeBase In allTypes
@@ -295,7 +295,7 @@ Public Class ChangeType
                 Dim typeFormat As TypeFormatInfo
                 Dim theTypeFile As TypeFile = DirectCast(ComboBoxTypeFile.SelectedItem, TypeFile)
                 Dim theType As TreeNodeBase = DirectCast(ListViewTypes.SelectedItems(0).Tag, TreeNodeBase)
-                typeFormat = New TypeFormatInfo(theType.NodeInfo.TypeIndex, theTypeFile.Scope, theTypeFile.ProgramId, TypeTreeSource.TypeValue)
+                typeFormat = New TypeFormatInfo(theType.NodeInfo.TypeIndex, theTypeFile.Scope, theTypeFile.ProgramId, TypeTreeSource.NetworkVariable)
                 ' The format is rebuilt from the default format's name, with the same scope and
                 ' program ID, so the stored type is keyed by format name and not by the type index
                 ' used just above.

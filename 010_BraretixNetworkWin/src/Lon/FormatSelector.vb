@@ -229,7 +229,7 @@ Public Class FormatSelector
             Else
                 ' Without a current format, the file with empty scope and empty program id is
                 ' chosen; if none matches, no file is selected and the list stays empty.
-                m_SelectedFormatFile = Me.GetFormatFile(FileScope.Empty, ProgramIdInfo.Empty)
+                m_SelectedFormatFile = Me.GetFormatFile(FileScope.Standard, ProgramIdInfo.Empty)
             End If
             cboFormatFile.SelectedItem = m_SelectedFormatFile
 

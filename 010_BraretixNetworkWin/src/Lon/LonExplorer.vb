@@ -713,21 +713,21 @@ Partial Public Class LonExplorer
     ''' <returns>Index to the icon</returns>
     Private Function GetImageIndexForFieldType(fieldType As NodeType) As LonExplorer.NodeImage
         Select Case fieldType
-            Case NodeType.ConfigStructNumericType, _
-                NodeType.ConfigStructNumericVariant, _
-                NodeType.ConfigStructEnumeratedType
+            Case NodeType.Struct, _
+                NodeType.Union, _
+                NodeType.Array
                 Return NodeImage.StructureField
 
             Case NodeType.BitField
                 Return NodeImage.BitField
 
-            Case NodeType.EnumeratedType
+            Case NodeType.Enumeration
                 Return NodeImage.EnumField
 
-            Case NodeType.None
+            Case NodeType.Null
                 Return NodeImage.NullField
 
-            Case NodeType.Unnamed
+            Case NodeType.Unknown
                 Return NodeImage.UnknownField
 
             Case NodeType.Float
@@ -912,9 +912,9 @@ Partial Public Class LonExplorer
         network.NetworkAttached = Me.chkNetworkAttached.Checked
 
         If Me.rbtnOnNet.Checked Then
-            network.ManagementMode = ManagementMode.ManagedOnNet
+            network.ManagementMode = ManagementMode.OnNet
         Else
-            network.ManagementMode = ManagementMode.ManagedOffNet
+            network.ManagementMode = ManagementMode.OffNet
         End If
 
         ' This is Nothing when the server offered no interfaces, and it is assigned as is.

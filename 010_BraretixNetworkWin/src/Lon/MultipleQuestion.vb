@@ -59,7 +59,7 @@ Public Class MultipleQuestion
         ' Any close not made by one of the four buttons, such as the title bar X or Alt+F4, leaves
         ' DialogResult not OK, so the answer becomes Cancel.
         If Me.DialogResult <> DialogResult.OK Then
-            m_Question.Result = QuestionResults.Cancel
+            m_Question.Result = QuestionResults.Canceled
         End If
     End Sub
 

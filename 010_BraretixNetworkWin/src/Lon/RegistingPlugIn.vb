@@ -529,21 +529,21 @@ Public Class RegistingPlugIn
         ' Clears the Cancel flag from the index so an event carrying it is handled like its base
         ' kind.
         Select Case e.Index And Not ProcessingEvents.Cancel
-            Case ProcessingEvents.StartDeviceType
+            Case ProcessingEvents.BeginSubsession
                 ResetProgressSession(e, ProgressBarDevices, LabelDevices, LabelDevicePercent)
             Case ProcessingEvents.StartedDeviceType
                 ProgressBarDevices.Value = ProgressBarDevices.Maximum
-            Case ProcessingEvents.ProcessingDeviceType
+            Case ProcessingEvents.ProcessingMethod
                 Increment(e, ProgressBarDevices, LabelDevices, LabelDevicePercent)
-            Case ProcessingEvents.DoneDeviceType
+            Case ProcessingEvents.EndSubsession
                 IncrementSession(e)
             Case ProcessingEvents.ProcessingDevice
                 LabelDevices.Text = GetFormatedMessage(e.Message)
             Case ProcessingEvents.StartNetwork
                 LabelDatabase.Text = GetFormatedMessage(e.Message)
-            Case ProcessingEvents.Start
+            Case ProcessingEvents.BeginSession
                 StartSession(e)
-            Case ProcessingEvents.Done
+            Case ProcessingEvents.EndSession
                 EndSession()
         End Select
 

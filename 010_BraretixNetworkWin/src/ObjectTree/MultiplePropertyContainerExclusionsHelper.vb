@@ -50,7 +50,7 @@ Public Class MultiplePropertyContainerExclusionsHelper
         If att Is Nothing Then Return True
         ' Only the None and SafeReset operation states can be shown. Every other state hides the
         ' property.
-        If att.OperationState <> PropertyOperationState.None AndAlso att.OperationState <> PropertyOperationState.SafeReset Then Return False
+        If att.OperationState <> PropertyOperationState.Normal AndAlso att.OperationState <> PropertyOperationState.Meaningless Then Return False
         Return True
     End Function
 

@@ -47,6 +47,14 @@ Public Class ObjectTreeDisplayer
         m_StandardActions.Add("CollapseAll", AddressOf CollapseAll)
         m_StandardActions.Add("ExpandAll", AddressOf ExpandAll)
         m_StandardActions.Add("Search", AddressOf ShowHideSearch)
+        m_StandardActions.Add("ShowHideDetails", AddressOf ShowHideDetails)
+
+        ' The details panel is shown or hidden like the tree, from a checked tool of the main toolbar.
+        Dim showHideDetailsTool As New StateButtonTool("ShowHideDetails", "")
+        showHideDetailsTool.SharedProps.Caption = "Show/Hide Details"
+        utmMain.Tools.Add(showHideDetailsTool)
+        utmMain.Toolbars("Main").Tools.AddTool("ShowHideDetails")
+        showHideDetailsTool.Checked = True
 
         ' Update which toolbuttons are enabled or disabled.
         utmMain.Tools("GoBack").SharedProps.Enabled = False
@@ -54,6 +62,15 @@ Public Class ObjectTreeDisplayer
 
         CustomizablePropertyManager.InvokeMethod("Window", Me)
 
+        ' Derived displayers set the initial state of the standard tools.
+        InitializeStandardActions()
+
+    End Sub
+
+    ''' <summary>
+    ''' Sets the initial state of the standard tools; the base keeps the designer's state.
+    ''' </summary>
+    Protected Overridable Sub InitializeStandardActions()
     End Sub
 
 #End Region
@@ -262,6 +279,17 @@ Public Class ObjectTreeDisplayer
             Else
                 Return Nothing
             End If
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' Returns the toolbars manager holding the standard tools.
+    ''' </summary>
+    <System.ComponentModel.Browsable(False), _
+    System.ComponentModel.DesignerSerializationVisibility(System.ComponentModel.DesignerSerializationVisibility.Hidden)> _
+    Protected ReadOnly Property Toolbars() As UltraToolbarsManager
+        Get
+            Return Me.utmMain
         End Get
     End Property
 
@@ -630,6 +658,13 @@ Public Class ObjectTreeDisplayer
         ' Toggle the tree panel.
         LayoutLogic.SuspendLayout(SplitContainer1)
         SplitContainer1.Panel1Collapsed = Not (SplitContainer1.Panel1Collapsed)
+        LayoutLogic.ResumeLayout(SplitContainer1)
+    End Sub
+
+    Private Sub ShowHideDetails()
+        ' The details panel follows the state of its tool.
+        LayoutLogic.SuspendLayout(SplitContainer1)
+        SplitContainer1.Panel2Collapsed = Not DirectCast(utmMain.Tools("ShowHideDetails"), StateButtonTool).Checked
         LayoutLogic.ResumeLayout(SplitContainer1)
     End Sub
 
