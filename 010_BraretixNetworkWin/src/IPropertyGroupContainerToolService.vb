@@ -30,4 +30,24 @@ Public Interface IPropertyGroupContainerToolService
   ''' <remarks></remarks>
   Sub RefreshPropertyGroupContainerTools(container As IPropertyGroupContainer)
 
+  ''' <summary>
+  ''' Returns the tools registered for the specified container.
+  ''' </summary>
+  ''' <param name="container">Owner of the tools.</param>
+  Function GetRegisteredPropertyGroupContainerTools(container As IPropertyGroupContainer) As List(Of Control)
+
+  ''' <summary>
+  ''' Registers one tool of the specified container.
+  ''' </summary>
+  ''' <param name="container">Owner of the tool.</param>
+  ''' <param name="tool">Tool to register.</param>
+  Sub RegisterPropertyGroupContainerTool(container As IPropertyGroupContainer, tool As Control)
+
+  ''' <summary>
+  ''' Unregisters one tool of the specified container.
+  ''' </summary>
+  ''' <param name="container">Owner of the tool.</param>
+  ''' <param name="tool">Tool to unregister.</param>
+  Sub UnregisteredPropertyGroupContainerTool(container As IPropertyGroupContainer, tool As Control)
+
 End Interface

@@ -359,8 +359,8 @@ Partial Class ObjectTreeDisplayer
         Me.ResumeLayout(False)
 
     End Sub
-    Friend WithEvents btnCancel As System.Windows.Forms.Button
-    Friend WithEvents btnOK As System.Windows.Forms.Button
+    Protected Friend WithEvents btnCancel As System.Windows.Forms.Button
+    Protected Friend WithEvents btnOK As System.Windows.Forms.Button
     Friend WithEvents SplitContainer1 As System.Windows.Forms.SplitContainer
     Friend WithEvents ConfigureCustomEnumerations_Fill_Panel As System.Windows.Forms.Panel
     Friend WithEvents errProvider As System.Windows.Forms.ErrorProvider

@@ -77,7 +77,16 @@ Public Class ObjectTreeDisplayer
 
 #Region "-- Form overrides --"
 
-    Private Sub ObjectTreeDisplayer_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
+    Protected Overridable Sub ObjectTreeDisplayer_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
+    End Sub
+
+    ''' <summary>
+    ''' Derived displayers may cancel the closing.
+    ''' </summary>
+    Protected Overridable Sub ObjectTreeDisplayer_FormClosing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.FormClosing
+    End Sub
+
+    Protected Overridable Sub ObjectTreeDisplayer_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
 
         ' Set first, so the selection changes made while closing do not rebuild the right panel.
         m_IsClosed = True
@@ -156,7 +165,7 @@ Public Class ObjectTreeDisplayer
 
     End Sub
 
-    Private Sub ObjectTreeDisplayer_Shown(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Shown
+    Protected Overridable Sub ObjectTreeDisplayer_Shown(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Shown
 
         ' Initiate display.
         m_IsClosed = False
@@ -283,6 +292,24 @@ Public Class ObjectTreeDisplayer
     End Property
 
     ''' <summary>
+    ''' Returns the standard actions, by the key of the tool that runs them.
+    ''' </summary>
+    Protected ReadOnly Property StandardActions() As Dictionary(Of String, Action)
+        Get
+            Return m_StandardActions
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' Returns the panel holding the OK and Cancel buttons.
+    ''' </summary>
+    Protected ReadOnly Property BottomPanel() As Panel
+        Get
+            Return Me.Panel1
+        End Get
+    End Property
+
+    ''' <summary>
     ''' Returns the toolbars manager holding the standard tools.
     ''' </summary>
     <System.ComponentModel.Browsable(False), _
@@ -313,7 +340,7 @@ Public Class ObjectTreeDisplayer
     ''' Assigns the given tree manager to the display.
     ''' </summary>
     ''' <param name="manager">The <see cref="DisplayableObjectTreeManager"/> to assign.</param>
-    Private Sub AssignTreeManager(ByVal manager As DisplayableObjectTreeManager)
+    Protected Overridable Sub AssignTreeManager(ByVal manager As DisplayableObjectTreeManager)
 
         'Remove handlers from current manager.
         If m_TreeManager IsNot Nothing Then
@@ -353,6 +380,14 @@ Public Class ObjectTreeDisplayer
             AddHandler Me.TreeManager.RefreshSortRequested, AddressOf OnTreeManagerRefreshSortRequested
         End If
 
+        OnTreeManagerChanged()
+
+    End Sub
+
+    ''' <summary>
+    ''' Called once a new tree manager (or none) is assigned.
+    ''' </summary>
+    Protected Overridable Sub OnTreeManagerChanged()
     End Sub
 
 
@@ -421,7 +456,7 @@ Public Class ObjectTreeDisplayer
         ' LoadTree passes False and sets all comparers together.
         AddObjectNode(obj, parentNodeCollection, True)
     End Sub
-    Private Sub AddObjectNode(ByVal obj As IDisplayableObject, ByVal parentNodeCollection As TreeNodesCollection, ByVal setSort As Boolean)
+    Protected Overridable Function AddObjectNode(ByVal obj As IDisplayableObject, ByVal parentNodeCollection As TreeNodesCollection, ByVal setSort As Boolean) As UltraTreeNode
 
         ' Create the node.
         Dim node As New UltraTreeNode(String.Empty, obj.DisplayName)
@@ -461,7 +496,9 @@ Public Class ObjectTreeDisplayer
             AddObjectNode(subObj, node.Nodes, setSort)
         Next
 
-    End Sub
+        Return node
+
+    End Function
 
     Private Sub SetTreeNodesSortComparers()
         ' If already set, then exit.
@@ -684,12 +721,21 @@ Public Class ObjectTreeDisplayer
         utvObjects.CollapseAll()
     End Sub
 
-    Private Sub ExpandAll()
+    Protected Overridable Sub ExpandAll()
         ' Bug in Infragistics control, that does not commit changes when expanding all the nodes while editing one.
         If utvObjects.ActiveNode IsNot Nothing AndAlso utvObjects.ActiveNode.IsEditing Then
             utvObjects.ActiveNode.EndEdit(False)
         End If
         utvObjects.ExpandAll()
+    End Sub
+
+    Protected Sub ExpandAll(ByVal expandType As ExpandAllType)
+        If utvObjects.ActiveNode IsNot Nothing AndAlso utvObjects.ActiveNode.IsEditing Then
+            utvObjects.ActiveNode.EndEdit(False)
+        End If
+        For Each node As UltraTreeNode In utvObjects.Nodes
+            node.ExpandAll(expandType)
+        Next
     End Sub
 
     Private Sub GoToPreviousView()
@@ -742,7 +788,7 @@ Public Class ObjectTreeDisplayer
         AdjustViewButtons()
     End Sub
 
-    Private Sub AdjustViewButtons()
+    Protected Overridable Sub AdjustViewButtons()
         ' Index 0 is the oldest entry, so Back is enabled only when something older than the
         ' current entry exists.
         utmMain.Tools("GoBack").SharedProps.Enabled = (m_CurrentNavigationHistoryIndex > 0)
@@ -760,7 +806,7 @@ Public Class ObjectTreeDisplayer
 
     End Sub
 
-    Private Sub utvObjects_AfterSelect(ByVal sender As Object, ByVal e As Infragistics.Win.UltraWinTree.SelectEventArgs) Handles utvObjects.AfterSelect
+    Protected Overridable Sub utvObjects_AfterSelect(ByVal sender As Object, ByVal e As Infragistics.Win.UltraWinTree.SelectEventArgs) Handles utvObjects.AfterSelect
 
         ' Update navigation history.
         If Me.m_AllowNavigationHistoryModification AndAlso utvObjects.SelectedNodes.Count > 0 Then
@@ -975,7 +1021,7 @@ Public Class ObjectTreeDisplayer
 
 #Region "-- Apply changes --"
 
-    Private Sub btnOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnOK.Click
+    Protected Overridable Sub btnOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnOK.Click
 
         ' Moving focus off the editor makes its pending value commit before validation runs.
         Try
@@ -986,6 +1032,7 @@ Public Class ObjectTreeDisplayer
             Me.Cursor = Cursors.WaitCursor
 
             ' Validate the object.
+            BeginValidateNodes()
             If ValidateNodes(Me.utvObjects.Nodes) AndAlso ValidateMultipleNodeSelction() Then
                 ' Save and close.
                 Me.TreeManager.SaveChanges(True)
@@ -1023,9 +1070,22 @@ Public Class ObjectTreeDisplayer
                 End If
             End If
         Finally
+            EndValidateNodes()
             Me.Cursor = Cursors.Default
         End Try
 
+    End Sub
+
+    ''' <summary>
+    ''' Called before the nodes are validated on OK.
+    ''' </summary>
+    Protected Overridable Sub BeginValidateNodes()
+    End Sub
+
+    ''' <summary>
+    ''' Called once the validation started by <see cref="BeginValidateNodes"/> is over.
+    ''' </summary>
+    Protected Overridable Sub EndValidateNodes()
     End Sub
 
     Private Sub btnCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCancel.Click
