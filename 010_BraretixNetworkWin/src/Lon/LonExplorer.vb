@@ -713,9 +713,7 @@ Partial Public Class LonExplorer
     ''' <returns>Index to the icon</returns>
     Private Function GetImageIndexForFieldType(fieldType As NodeType) As LonExplorer.NodeImage
         Select Case fieldType
-            Case NodeType.Struct, _
-                NodeType.Union, _
-                NodeType.Array
+            Case NodeType.Struct
                 Return NodeImage.StructureField
 
             Case NodeType.BitField
