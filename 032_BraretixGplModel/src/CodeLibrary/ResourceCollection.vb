@@ -28,7 +28,7 @@ Namespace CodeLibrary
 
         Public Function GetResource(resourceType As Type, index As Integer) As ResourceUsageInfo Implements IResourceContainer.GetResource
 
-            For Each item In Me
+            For Each item As ResourceUsageInfo In Me
                 ' The runtime type must equal resourceType exactly, so an item of a subclass is
                 ' not returned. Returns Nothing when no item matches.
                 If item.GetType() Is resourceType AndAlso item.Index = index Then

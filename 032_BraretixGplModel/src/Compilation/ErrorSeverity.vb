@@ -26,5 +26,12 @@ Namespace Compilation
       ''' </summary>
       ''' ----------------------------------------------------------------------
       Message = 2
+
+      ''' ----------------------------------------------------------------------
+      ''' <summary>
+      ''' An error which blocks sending the output to the device
+      ''' </summary>
+      ''' ----------------------------------------------------------------------
+      [Error] = 3
    End Enum
 End Namespace

@@ -71,9 +71,9 @@ Namespace Compilation.NeuronChip
                 Case InstructionCode.Branch
                     Return (Me.Code = NeuronChipInstructionCode.Branch)
                 Case InstructionCode.BranchZero
-                    Return (Me.Code = NeuronChipInstructionCode.BranchIfZero)
+                    Return (Me.Code = NeuronChipInstructionCode.BranchZero)
                 Case InstructionCode.BranchNotZero
-                    Return (Me.Code = NeuronChipInstructionCode.BranchIfNotZero)
+                    Return (Me.Code = NeuronChipInstructionCode.BranchNotZero)
                 Case Else
                     Return False
             End Select

@@ -100,10 +100,10 @@ Namespace Compilation.ShortStack
                     Return (Me.Code = ShortStackInstructionCode.Branch)
 
                 Case StackBased.InstructionCode.BranchZero
-                    Return (Me.Code = ShortStackInstructionCode.BranchIfZero)
+                    Return (Me.Code = ShortStackInstructionCode.BranchZero)
 
                 Case StackBased.InstructionCode.BranchNotZero
-                    Return (Me.Code = ShortStackInstructionCode.BranchIfNotZero)
+                    Return (Me.Code = ShortStackInstructionCode.BranchNotZero)
 
                 Case Else
                     Return False

@@ -522,7 +522,7 @@ Namespace Compilation.StackBased
           instruction.Parameters.Add(Me.m_Compiler.CreateStackPointerParameter(outputIndex))
           instruction.Parameters.Add(Me.m_Compiler.CreateStackPointerParameter(index))
         End If
-        Output.AddCodeInstruction(instruction)
+        Me.Output.AddCodeInstruction(instruction)
 
         Dim val As OutputUsageInfo = Me.m_Values(outputIndex)
         Me.m_Values.RemoveAt(outputIndex)
