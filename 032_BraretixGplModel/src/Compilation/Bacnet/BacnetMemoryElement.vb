@@ -794,5 +794,27 @@ Namespace Compilation.Bacnet
 		GenericExtensionBitOutput = 176
 
 #End Region
+
+#Region "Names used by the value and loop compilation"
+
+		AnalogValuePresentValue = AnalogValue
+		AnalogValueStatusFlags = AnalogValueFlag
+		AnalogValuePriority = AnalogValuePriorityOverride
+		''' <summary>
+		''' Analog Value Update Received Flag
+		''' </summary>
+		AnalogValueUpdate = 119
+		BinaryValuePresentValue = BinaryValue
+		BinaryValueStatusFlags = BinaryValueFlag
+		BinaryValuePriority = BinaryValuePriorityOverride
+		''' <summary>
+		''' Binary Value Update Received Flag
+		''' </summary>
+		BinaryValueUpdate = 120
+		AlarmSetpoint = AnalogValueAlarmSetpoint
+		AlarmValue = BinaryValueAlarmValue
+		LoopStatusFlags = LoopFlag
+
+#End Region
 	End Enum
 End Namespace

@@ -683,7 +683,7 @@ Namespace Compilation.NeuronChip
                     ' electrical fault flag.
                     m_Compiler.Output.AddCodeInstruction(New NeuronChipInstruction(NeuronChipInstructionCode.GetObjectStatus, $"Get electrical fault flag of input #{hardwareInput.Index}",
                                                                                        New LiteralParameter(nvIndex, 1),
-                                                                                       New LiteralParameter(ObjectStatus.LoadFault, 1)))
+                                                                                       New LiteralParameter(ObjectStatusFlags.ElectricalFault, 1)))
                 End If
             End If
         End Sub

@@ -27,7 +27,7 @@ Namespace Compilation.ShortStack
             ' A missing condition is reported as a critical error. An empty condition is then
             ' substituted so the code below can still read condition.Index without a null check.
             If (condition Is Nothing) Then
-                m_Compiler.Output.AddError(node.Block, Nothing, port, node.Block.Document, $"The condition '{block.Condition}' cannot be found.", CodeGeneration.ErrorSeverity.Critical)
+                m_Compiler.Output.AddError(node.Block, Nothing, port, node.Block.Document, $"The condition '{block.Condition}' cannot be found.", ErrorSeverity.Critical)
                 condition = New Configuration.Common.SmartVueCondition()
             End If
 
@@ -206,7 +206,7 @@ Namespace Compilation.ShortStack
                         ' critical error is reported and nothing is emitted for this call. When
                         ' Reset is connected, this case still emits no instruction of its own.
                         If (Not block.ResetInput.IsConnectedPhysically()) Then
-                            m_Compiler.Output.AddError(node.Block, Nothing, block.ResetInput, node.Block.Document, "When ""InitValue"" is connected, ""Reset"" must be connected too.", CodeGeneration.ErrorSeverity.Critical)
+                            m_Compiler.Output.AddError(node.Block, Nothing, block.ResetInput, node.Block.Document, "When ""InitValue"" is connected, ""Reset"" must be connected too.", ErrorSeverity.Critical)
                             Exit Sub
                         End If
 
@@ -291,7 +291,7 @@ Namespace Compilation.ShortStack
 
                     Case port Is block.InitValueInput
                         If (Not block.ResetInput.IsConnectedPhysically()) Then
-                            m_Compiler.Output.AddError(node.Block, Nothing, block.ResetInput, node.Block.Document, "When ""InitValue"" is connected, ""Reset"" must be connected too.", CodeGeneration.ErrorSeverity.Critical)
+                            m_Compiler.Output.AddError(node.Block, Nothing, block.ResetInput, node.Block.Document, "When ""InitValue"" is connected, ""Reset"" must be connected too.", ErrorSeverity.Critical)
                             Exit Sub
                         End If
 

@@ -118,6 +118,12 @@ Namespace Compilation.ShortStack
     ''' modifier uses 255, where DROPX uses 65535.
     ''' </summary>
     <StackBased.InstructionText("LOADCFG")> <StackBased.InstructionStackModifier(0, 0, 255, True)> LoadDynamicConfig = 78
+    ''' <summary>
+    ''' Reads (or writes) a LonMark object's field; parameter 1 is the count of values pushed
+    ''' before it, which the instruction takes off the stack. A read leaves the value read.
+    ''' </summary>
+    <StackBased.InstructionText("RDLMO")> <StackBased.InstructionStackModifier(1, 1, 255, True)> ReadLonMarkObject = &H4F
+    <StackBased.InstructionText("WRLMO")> <StackBased.InstructionStackModifier(1, -1, 255, True)> WriteLonMarkObject = &H50
 
 
   End Enum
