@@ -30,7 +30,7 @@ End Class
 
 Partial Public MustInherit Class Device
 
-    Public MustOverride ReadOnly Property IsEnabledForCommunication As Boolean
+    Public MustOverride ReadOnly Property IsEnabledForCommunication As Boolean Implements IDevice.IsEnabledForCommunication
 
     ''' <summary>
     ''' This device when the identifier is its own; each technology says what identifies a device.

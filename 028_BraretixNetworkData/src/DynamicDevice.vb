@@ -129,7 +129,7 @@ Public Class DynamicDevice
     End Function
 
 
-    Public ReadOnly Property IsEnabledForCommunication() As Boolean Implements Services.IConnectionService.IsEnabledForCommunication
+    Public ReadOnly Property IsEnabledForCommunication() As Boolean Implements Services.IConnectionService.IsEnabledForCommunication, IDevice.IsEnabledForCommunication
         Get
             ' The generic device is always enabled.
             Return True

@@ -3,6 +3,8 @@ Public Interface IDevice
 
   ReadOnly Property AccessKeyValue() As String
 
+  ReadOnly Property IsEnabledForCommunication() As Boolean
+
   ''' <summary>
   ''' Each implementation sets the compatibility rule; only the signature is fixed here.
   ''' </summary>
