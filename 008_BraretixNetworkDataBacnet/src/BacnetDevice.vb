@@ -1237,4 +1237,17 @@ Partial Public Class BacnetDevice
 		Return New BacnetReadPropertyHelper(Me)
 	End Function
 
+	''' <summary>
+	''' The BACnet network that holds this device.
+	''' </summary>
+	Public Shadows ReadOnly Property Network As BacnetNetwork
+		Get
+			Return DirectCast(MyBase.Network, BacnetNetwork)
+		End Get
+	End Property
+
+	Public Function CreateUnconfirmedPrivateTransferManager() As IUnconfirmedPrivateTransferManager Implements IBacnetService.CreateUnconfirmedPrivateTransferManager
+		Return New UnconfirmedPrivateTransferManager(DirectCast(ObjectServer, BacnetObjectServer), 0, Me.Network.Handle, Me.Handle)
+	End Function
+
 End Class

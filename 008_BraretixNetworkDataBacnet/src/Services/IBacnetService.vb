@@ -68,6 +68,8 @@ Public Interface IBacnetService
 
     Function CreateReadPropertyHelper() As ReadPropertyHelper
 
+    Function CreateUnconfirmedPrivateTransferManager() As IUnconfirmedPrivateTransferManager
+
 End Interface
 
 End Namespace

@@ -207,7 +207,7 @@ Namespace Configuration.Bacnet.ViewModel
             MyBase.OnReinitializeViewProperties()
         End Sub
 
-        Protected Overrides Sub OnModelResourcePropertyChanged(sender As Object, e As System.ComponentModel.PropertyChangedEventArgs)
+        Protected Overrides Sub OnModelResourcePropertyChanged(sender As Object, e As PropertyChangedEventArgs)
             MyBase.OnModelResourcePropertyChanged(sender, e)
 
             ' A new resource format can change which values apply. Both enum providers are removed

@@ -620,7 +620,7 @@ Namespace Configuration.Bacnet.ViewModel
             Return True
         End Function
 
-        Protected Overrides Sub OnModelResourcePropertyChanged(sender As Object, e As System.ComponentModel.PropertyChangedEventArgs)
+        Protected Overrides Sub OnModelResourcePropertyChanged(sender As Object, e As PropertyChangedEventArgs)
             MyBase.OnModelResourcePropertyChanged(sender, e)
 
             Select Case True

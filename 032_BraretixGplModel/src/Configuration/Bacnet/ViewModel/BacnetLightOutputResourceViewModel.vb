@@ -418,7 +418,7 @@ Namespace Configuration.Bacnet.ViewModel
             MyBase.Dispose(disposing)
         End Sub
 
-        Protected Overrides Sub OnModelResourcePropertyChanged(sender As Object, e As System.ComponentModel.PropertyChangedEventArgs)
+        Protected Overrides Sub OnModelResourcePropertyChanged(sender As Object, e As PropertyChangedEventArgs)
             Dim shouldUpdateUnits As Boolean = True
             MyBase.OnModelResourcePropertyChanged(sender, e)
 

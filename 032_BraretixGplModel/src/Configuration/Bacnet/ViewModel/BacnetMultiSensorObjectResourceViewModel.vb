@@ -141,7 +141,7 @@ Namespace Configuration.Bacnet.ViewModel
     ''' Only an ObjectUnit change re-runs UpdateUnits. Other property changes leave CovIncrement and
     ''' the alarm limits on their current units.
     ''' </summary>
-    Protected Overrides Sub OnModelResourcePropertyChanged(sender As Object, e As System.ComponentModel.PropertyChangedEventArgs)
+    Protected Overrides Sub OnModelResourcePropertyChanged(sender As Object, e As PropertyChangedEventArgs)
       MyBase.OnModelResourcePropertyChanged(sender, e)
       Select Case True
         Case e.PropertyName.Equals("ObjectUnit")

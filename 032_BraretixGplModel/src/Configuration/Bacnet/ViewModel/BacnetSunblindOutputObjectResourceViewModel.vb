@@ -144,7 +144,7 @@ Namespace Configuration.Bacnet.ViewModel
 
         End Sub
 
-        Protected Overrides Sub OnModelResourcePropertyChanged(sender As Object, e As System.ComponentModel.PropertyChangedEventArgs)
+        Protected Overrides Sub OnModelResourcePropertyChanged(sender As Object, e As PropertyChangedEventArgs)
             Dim shouldUpdateUnits As Boolean = True
             MyBase.OnModelResourcePropertyChanged(sender, e)
             ' shouldUpdateUnits is always True here, so units refresh only when ObjectUnit
