@@ -342,6 +342,14 @@ namespace Braretix.Network.Data.Rest.Services.V2.Bacnet
         }
 
         /// <summary>
+        /// The v2 API carries no unconfirmed private transfers; only v1 devices are debugged through them.
+        /// </summary>
+        public IUnconfirmedPrivateTransferManager CreateUnconfirmedPrivateTransferManager()
+        {
+            throw new NotSupportedException();
+        }
+
+        /// <summary>
         /// Gets the BACNet object using the type of the object and his instance id.
         /// </summary>
         /// <typeparam name="T">The type of the BACNet object.</typeparam>
