@@ -556,7 +556,7 @@ Partial Public Class BacnetDevice
 	''' <summary>
 	''' Gets an object of type T with the provided instance id. When the object hasn't been found Nothing is returned.
 	''' </summary>
-	Public Function GetObject(Of T As StandardBacnetObject)(ByVal instanceId As Integer) As T
+	Public Function GetObject(Of T As StandardBacnetObject)(ByVal instanceId As Integer) As T Implements IBacnetService.GetObject
 		For Each obj In Me.Objects
 			Dim t1 = TryCast(obj, T)
 			' The first object matching both type and instance id is returned.
@@ -567,7 +567,7 @@ Partial Public Class BacnetDevice
 		Return Nothing
 	End Function
 
-	Public Function GetObject(identifier As ObjectIdentifier) As StandardBacnetObject
+	Public Function GetObject(identifier As ObjectIdentifier) As StandardBacnetObject Implements IBacnetService.GetObject
 		For Each obj In Me.Objects
 			If obj.ObjectIdentifier = identifier Then Return obj
 		Next
@@ -1243,6 +1243,12 @@ Partial Public Class BacnetDevice
 	Public Shadows ReadOnly Property Network As BacnetNetwork
 		Get
 			Return DirectCast(MyBase.Network, BacnetNetwork)
+		End Get
+	End Property
+
+	Public ReadOnly Property LocalDeviceId As Integer Implements IBacnetService.LocalDeviceId
+		Get
+			Return Me.Network.LocalDeviceId
 		End Get
 	End Property
 

@@ -13,6 +13,12 @@ Public Interface IBacnetService
 
     ReadOnly Property Objects As GenericNetworkObjectCollection(Of StandardBacnetObject)
 
+    ReadOnly Property LocalDeviceId As Integer
+
+    Function GetObject(Of T As StandardBacnetObject)(instanceId As Integer) As T
+
+    Function GetObject(identifier As ObjectIdentifier) As StandardBacnetObject
+
     Sub RefreshState()
 
     ''' <summary>

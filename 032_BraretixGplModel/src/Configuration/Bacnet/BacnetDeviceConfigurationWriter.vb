@@ -133,7 +133,7 @@ Public Class BacnetDeviceConfigurationWriter
     ''' <summary>
     '''  Rebuilds the device object list asynchronously.
     ''' </summary>
-    Public Function RebuildObjectListAsync() As Task
+    Public Function RebuildObjectListAsync() As System.Threading.Tasks.Task
         Return ObjectListRebuilder.RebuildAsync()
     End Function
 

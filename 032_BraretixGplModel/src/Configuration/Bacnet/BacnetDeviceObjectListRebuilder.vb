@@ -35,7 +35,7 @@ Namespace Configuration.Bacnet
         Private m_LastBusyCheckTimeStamp = DateTime.Now
 
         Private m_CancellationTokenSource As CancellationTokenSource
-        Private m_Task As Task
+        Private m_Task As System.Threading.Tasks.Task
 
         Private m_Logger As NLog.Logger = NLog.LogManager.GetLogger(Logging.LoggerNameProvider.Synchronization)
         Public ReadOnly Property Platform As Platform
@@ -47,7 +47,7 @@ Namespace Configuration.Bacnet
         ''' Returns the pending task when there is one, so repeated RebuildAsync calls share a
         ''' single rebuild instead of queueing several.
         ''' </summary>
-        Private Function CreateTask() As Task
+        Private Function CreateTask() As System.Threading.Tasks.Task
             SyncLock Me
                 ' Check if a task is already running (or is about to be cancelled)
                 If m_Task IsNot Nothing Then
@@ -59,7 +59,7 @@ Namespace Configuration.Bacnet
                 ' The task clears the slot itself once its wait is over. A request made while the
                 ' command is being sent then starts a new task instead of joining one that can no
                 ' longer be cancelled.
-                Dim rebuildTask = Task.Run(
+                Dim rebuildTask = System.Threading.Tasks.Task.Run(
                     Sub()
                         ' Wait for traffic on the bus to reach a reasonable level
                         WaitBeforeAsyncRebuild(ct)
@@ -182,7 +182,7 @@ Namespace Configuration.Bacnet
             End If
         End Sub
 
-        Public Function RebuildAsync() As Task
+        Public Function RebuildAsync() As System.Threading.Tasks.Task
             Return CreateTask()
         End Function
 
@@ -199,7 +199,7 @@ Namespace Configuration.Bacnet
             While Not ShouldAsyncRebuild()
                 ' Polls every 100 ms. On cancellation the wait throws, which ends the task before
                 ' any rebuild command is sent.
-                Task.Delay(100, cancellationToken).Wait()
+                System.Threading.Tasks.Task.Delay(100, cancellationToken).Wait()
                 cancellationToken.ThrowIfCancellationRequested()
             End While
         End Sub

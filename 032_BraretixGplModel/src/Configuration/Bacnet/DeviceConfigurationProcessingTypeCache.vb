@@ -1,4 +1,5 @@
 Imports Braretix.Network.Data
+Imports Braretix.Gpl.Model.Configuration.Common
 
 Namespace Configuration.Bacnet
 ''' <summary>

@@ -24,7 +24,7 @@ Namespace Platforms.Bacnet
             Catch Ex As FieldBusTransactionException
                 ' A device that rejects this proprietary service also reads as revision 0; every
                 ' other transaction error is rethrown.
-                If Ex.ErrorClass = ErrorClass.AccessDenied AndAlso Ex.ErrorCode = ErrorCode.UnknownProprietaryService Then
+                If Ex.ErrorClass = ErrorClass.Services AndAlso Ex.ErrorCode = ErrorCode.ServiceRequestDenied Then
                     Return 0
                 Else
                     Throw
