@@ -308,11 +308,11 @@ Namespace Configuration.Bacnet
                     If (Me.MacAddressLength.Value = 0) Then
                         'our type is not device, so we should have mac in our mac address array
                         If (Me.Network.Value = 0) Then
-                            Me.Type.Value = Braretix.Network.Data.Bacnet.BacnetRecipientType.LocalBroadcast
+                            Me.Type.Value = BacnetRecipientType.LocalBroadcast
                         ElseIf (Me.Network.Value = 65535) Then
-                            Me.Type.Value = Braretix.Network.Data.Bacnet.BacnetRecipientType.GlobalBroadcast
+                            Me.Type.Value = BacnetRecipientType.GlobalBroadcast
                         Else
-                            Me.Type.Value = Braretix.Network.Data.Bacnet.BacnetRecipientType.RemoteBroadcast
+                            Me.Type.Value = BacnetRecipientType.RemoteBroadcast
                         End If
                     End If
             End Select

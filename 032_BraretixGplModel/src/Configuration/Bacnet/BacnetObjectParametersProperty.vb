@@ -132,7 +132,7 @@ Public Class BacnetObjectParametersProperty
         If ObjectUnit.Value = EngineeringUnits.NoUnits Then
             CovIncrement.SetBaseUnits(Nothing)
         Else
-            CovIncrement.SetBaseUnits(UnitsManager.GetUnit(ObjectUnit.Value))
+            CovIncrement.SetBaseUnits(UnitsManager.GetUnit(CType(ObjectUnit.Value, EngineeringUnits)))
         End If
         CovIncrement.NotifyValueChanged(CovIncrement, Nothing)
     End Sub
