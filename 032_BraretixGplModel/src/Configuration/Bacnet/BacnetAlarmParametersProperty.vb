@@ -68,7 +68,7 @@ Public Class BacnetAlarmParametersProperty
     Sub New(owner As Object, name As String)
         MyBase.New(owner, name)
 
-        AddNewElement(New ScalarWithUnitsProperty(Me, "TimeDelay", ScalarPropertyType.UnsignedInteger16Bits, Network.Data.Units.EngineeringUnits.BACnetTime))
+        AddNewElement(New ScalarWithUnitsProperty(Me, "TimeDelay", ScalarPropertyType.UnsignedInteger16Bits, Network.Data.Units.EngineeringUnits.Seconds))
         AddNewElement(New ScalarProperty(Me, "NotificationClassInstance", ScalarPropertyType.UnsignedInteger8Bits))
         AddNewElement(New ScalarProperty(Me, "HighLimit", ScalarPropertyType.Real32Bits))
         AddNewElement(New ScalarProperty(Me, "LowLimit", ScalarPropertyType.Real32Bits))

@@ -83,16 +83,16 @@ Public Class BacnetAutomaticTimeSyncResource
         MyBase.Properties.Add(New DynamicArrayProperty(Of BacnetRecipientProperty)(Me, "UtcRecipients", 0, 5))
         ' Both time values are stored in milliseconds and shown in minutes, with the shown unit
         ' frozen further down.
-        MyBase.Properties.Add(New ScalarWithUnitsProperty(Me, "TimeSyncInterval", ScalarPropertyType.UnsignedInteger32Bits, EngineeringUnits.BACNET_UNITS_MILLISECONDS))
+        MyBase.Properties.Add(New ScalarWithUnitsProperty(Me, "TimeSyncInterval", ScalarPropertyType.UnsignedInteger32Bits, EngineeringUnits.Milliseconds))
         MyBase.Properties.Add(New BooleanProperty(Me, "AlignInterval"))
-        MyBase.Properties.Add(New ScalarWithUnitsProperty(Me, "IntervalOffset", ScalarPropertyType.UnsignedInteger32Bits, EngineeringUnits.BACNET_UNITS_MILLISECONDS))
+        MyBase.Properties.Add(New ScalarWithUnitsProperty(Me, "IntervalOffset", ScalarPropertyType.UnsignedInteger32Bits, EngineeringUnits.Milliseconds))
         MyBase.Properties.Add(New DynamicArrayProperty(Of StringProperty)(Me, "RecipientNames", 0, 5, New Object() {32}))
         MyBase.Properties.Add(New DynamicArrayProperty(Of StringProperty)(Me, "UtcRecipientNames", 0, 5, New Object() {32}))
         MyBase.Properties.Add(New ArrayProperty(Of EnumerationProperty(Of BacnetRecipientType))(Me, "RecipientTypes", 5, New Object() {1}))
         MyBase.Properties.Add(New ArrayProperty(Of EnumerationProperty(Of BacnetRecipientType))(Me, "UtcRecipientTypes", 5, New Object() {1}))
 
-        Me.TimeSyncInterval.Units = UnitsManager.GetUnit(EngineeringUnits.BACNET_UNITS_MINUTES)
-        Me.IntervalOffset.Units = UnitsManager.GetUnit(EngineeringUnits.BACNET_UNITS_MINUTES)
+        Me.TimeSyncInterval.Units = UnitsManager.GetUnit(EngineeringUnits.Minutes)
+        Me.IntervalOffset.Units = UnitsManager.GetUnit(EngineeringUnits.Minutes)
         Me.TimeSyncInterval.FreezeUnits = True
         Me.IntervalOffset.FreezeUnits = True
 

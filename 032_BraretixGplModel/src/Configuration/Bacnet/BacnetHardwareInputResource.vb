@@ -257,11 +257,11 @@ Namespace Configuration.Bacnet
                 Dim sUnit As Unit
                 Select Case SignalType.Value
                     Case InputSignalType.Current0To20Milliamps
-                        sUnit = UnitsManager.GetUnit(EngineeringUnits.ElectricCurrent__mA)
+                        sUnit = UnitsManager.GetUnit(EngineeringUnits.Milliamperes)
                     Case InputSignalType.Resistance
-                        sUnit = UnitsManager.GetUnit(EngineeringUnits.Resistance__ohm)
+                        sUnit = UnitsManager.GetUnit(EngineeringUnits.Ohms)
                     Case InputSignalType.Voltage0To10Volts, InputSignalType.Voltage0To5Volts
-                        sUnit = UnitsManager.GetUnit(EngineeringUnits.ElectricPotential__V)
+                        sUnit = UnitsManager.GetUnit(EngineeringUnits.Volts)
                     Case Else
                         sUnit = UnitsManager.GetUnit(EngineeringUnits.NoUnits)
                 End Select
@@ -687,9 +687,9 @@ Namespace Configuration.Bacnet
             Else
                 Dim unit As Unit
                 If String.Equals(thermistor.Degrees, "C", StringComparison.InvariantCultureIgnoreCase) Then
-                    unit = UnitsManager.GetUnit(EngineeringUnits.Centigrade)
+                    unit = UnitsManager.GetUnit(EngineeringUnits.DegreesCelsius)
                 ElseIf String.Equals(thermistor.Degrees, "F", StringComparison.InvariantCultureIgnoreCase) Then
-                    unit = UnitsManager.GetUnit(EngineeringUnits.Fahrenheit)
+                    unit = UnitsManager.GetUnit(EngineeringUnits.DegreesFahrenheit)
                 Else
                     Throw New NotSupportedException($"{thermistor.Degrees} is not a supported degrees value for thermistor type id {ThermistorType.Value} in definition file.")
                 End If
@@ -697,9 +697,9 @@ Namespace Configuration.Bacnet
                 Dim targetUnit As Unit
                 ' With no ResourceManager the target unit is Centigrade.
                 If ResourceManager Is Nothing OrElse ResourceManager.Project.MeasurementSystem = MeasurementSystem.Metric Then
-                    targetUnit = UnitsManager.GetUnit(EngineeringUnits.Centigrade)
+                    targetUnit = UnitsManager.GetUnit(EngineeringUnits.DegreesCelsius)
                 Else
-                    targetUnit = UnitsManager.GetUnit(EngineeringUnits.Fahrenheit)
+                    targetUnit = UnitsManager.GetUnit(EngineeringUnits.DegreesFahrenheit)
                 End If
 
                 ' Only the overlap of the two tables is copied. Thermistor points beyond the table
@@ -929,9 +929,9 @@ Namespace Configuration.Bacnet
                                 ' as it was.
                                 Case InputSignalInterpretation.Thermistor
                                     If ResourceManager Is Nothing OrElse ResourceManager.Project.MeasurementSystem = MeasurementSystem.Metric Then
-                                        ObjectUnit.Value = EngineeringUnits.Centigrade
+                                        ObjectUnit.Value = EngineeringUnits.DegreesCelsius
                                     Else
-                                        ObjectUnit.Value = EngineeringUnits.Fahrenheit
+                                        ObjectUnit.Value = EngineeringUnits.DegreesFahrenheit
                                     End If
 
                                 Case Else
@@ -1322,11 +1322,11 @@ Namespace Configuration.Bacnet
             If SignalInterpretation.Value = InputSignalInterpretation.SetpointOffset OrElse SignalInterpretation.Value = InputSignalInterpretation.Thermistor Then
                 Dim unitFormat As EngineeringUnitsFormat
                 If newSystem = MeasurementSystem.Metric Then
-                    unitFormat = New EngineeringUnitsFormat(EngineeringUnits.Centigrade)
+                    unitFormat = New EngineeringUnitsFormat(EngineeringUnits.DegreesCelsius)
                 Else
                     ' Setpoint offset inputs use DegreesDelta in imperial and Centigrade in
                     ' metric. Thermistor inputs switch between Centigrade and Fahrenheit.
-                    unitFormat = CType(IIf(SignalInterpretation.Value = InputSignalInterpretation.SetpointOffset, New EngineeringUnitsFormat(EngineeringUnits.DegreesDelta), New EngineeringUnitsFormat(EngineeringUnits.Fahrenheit)), EngineeringUnitsFormat)
+                    unitFormat = CType(IIf(SignalInterpretation.Value = InputSignalInterpretation.SetpointOffset, New EngineeringUnitsFormat(EngineeringUnits.DeltaDegreesFahrenheit), New EngineeringUnitsFormat(EngineeringUnits.DegreesFahrenheit)), EngineeringUnitsFormat)
                 End If
                 ResourceFormat = unitFormat
                 ObjectUnit.Value = CType(unitFormat.Units.Id, Double)

@@ -314,7 +314,7 @@ Namespace Configuration.Bacnet
 			' Bit 0 is the reverse-action flag described on Options.
 			Me.Options.Bits(0).ChangeName("ReverseAction")
 
-			Me.ObjectUnit.Value = CDbl(EngineeringUnits.NoMeasurableUnit)
+			Me.ObjectUnit.Value = CDbl(EngineeringUnits.NoUnits)
 
 			Me.Visible.Value = False
 			' Visible is not written to the device stream. It is derived from Active whenever the
@@ -471,7 +471,7 @@ Namespace Configuration.Bacnet
 
 						' The unit is reset first. Types that set no unit (digital, pulse,
 						' floating, unassigned) then end with NoMeasurableUnit.
-						Me.ObjectUnit.Value = CDbl(EngineeringUnits.NoMeasurableUnit)
+						Me.ObjectUnit.Value = CDbl(EngineeringUnits.NoUnits)
 
 						Select Case Me.SignalType.Value
 							Case OutputSignalType.Analog0To20Milliamps
@@ -513,7 +513,7 @@ Namespace Configuration.Bacnet
 						Me.UpdateCovIncrementUnit()
 
 						' With no measurable unit, the current format is left in place.
-						If Me.ObjectUnit.Value <> CDbl(EngineeringUnits.NoMeasurableUnit) Then
+						If Me.ObjectUnit.Value <> CDbl(EngineeringUnits.NoUnits) Then
 							Me.ResourceFormat = New EngineeringUnitsFormat(UnitsManager.GetUnit(CType(Me.ObjectUnit.Value, EngineeringUnits)))
 						End If
 				End Select
@@ -554,7 +554,7 @@ Namespace Configuration.Bacnet
 		''' After deserialization it is re-derived so it matches the loaded ObjectUnit.
 		''' </summary>
 		Private Sub UpdateCovIncrementUnit()
-			If Me.ObjectUnit.Value = CDbl(EngineeringUnits.NoMeasurableUnit) Then
+			If Me.ObjectUnit.Value = CDbl(EngineeringUnits.NoUnits) Then
 				Me.CovIncrement.SetBaseUnits(Nothing)
 			Else
 				Me.CovIncrement.SetBaseUnits(UnitsManager.GetUnit(CType(Me.ObjectUnit.Value, EngineeringUnits)))
@@ -659,7 +659,7 @@ Namespace Configuration.Bacnet
 
 				Case Else
 					' Analog and PWM outputs get a unit format only when a measurable unit is set.
-					If Me.ObjectUnit.Value <> CDbl(EngineeringUnits.NoMeasurableUnit) Then
+					If Me.ObjectUnit.Value <> CDbl(EngineeringUnits.NoUnits) Then
 						Me.ResourceFormat = New EngineeringUnitsFormat(UnitsManager.GetUnit(CType(Me.ObjectUnit.Value, EngineeringUnits)))
 					Else
 						Me.ResourceFormat = Nothing

@@ -163,7 +163,7 @@ Namespace Configuration.Bacnet
 
           ' Linked temperature objects use absolute temperature units that follow the project's
           ' measurement system.
-          Dim objectUnit As EngineeringUnits = CType(IIf(Me.Project.MeasurementSystem = MeasurementSystem.Metric, EngineeringUnits.DEG_CELSIUS, EngineeringUnits.DEG_FAHRENHEIT), EngineeringUnits)
+          Dim objectUnit As EngineeringUnits = CType(IIf(Me.Project.MeasurementSystem = MeasurementSystem.Metric, EngineeringUnits.DegreesCelsius, EngineeringUnits.DegreesFahrenheit), EngineeringUnits)
           resource = CType(Me.ResourceManager.CreateInactiveResource(GetType(BacnetMultiSensorTemperatureObjectResource), Me.Index), BacnetMultiSensorTemperatureObjectResource)
           resource.ObjectName.Value = GetDefaultObjectResourceName(GetType(BacnetMultiSensorTemperatureObjectResource), Index)
           resource.ObjectUnit.Value = CInt(objectUnit)
@@ -220,7 +220,7 @@ Namespace Configuration.Bacnet
           Dim displayNameAttribute As DescriptionAttribute = Nothing
           displayNameAttribute = CType(Attribute.GetCustomAttribute(Me.GetType(), GetType(DescriptionAttribute), False), DescriptionAttribute)
 
-          Dim objectUnit As EngineeringUnits = CType(IIf(Me.Project.MeasurementSystem = MeasurementSystem.Metric, EngineeringUnits.DEG_CELSIUS, EngineeringUnits.DEG_FAHRENHEIT), EngineeringUnits)
+          Dim objectUnit As EngineeringUnits = CType(IIf(Me.Project.MeasurementSystem = MeasurementSystem.Metric, EngineeringUnits.DegreesCelsius, EngineeringUnits.DegreesFahrenheit), EngineeringUnits)
           resource = CType(Me.ResourceManager.CreateInactiveResource(GetType(BacnetMultiSensorRemoteTemperatureObjectResource), Me.Index), BacnetMultiSensorRemoteTemperatureObjectResource)
           resource.ObjectName.Value = GetDefaultObjectResourceName(GetType(BacnetMultiSensorRemoteTemperatureObjectResource), Index)
           resource.ObjectUnit.Value = CInt(objectUnit)
@@ -268,7 +268,7 @@ Namespace Configuration.Bacnet
 
       ' The offsets are temperature differences, so they take the per-degree offset units rather
       ' than the absolute units given to the linked objects.
-      Dim units As EngineeringUnits = CType(IIf(Me.Project.MeasurementSystem = MeasurementSystem.Metric, EngineeringUnits.DEG_CELSIUS_PER_CELCIUS_OFFSET, EngineeringUnits.DEG_FAHRENHEIT_PER_CELCIUS_OFFSET), EngineeringUnits)
+      Dim units As EngineeringUnits = CType(IIf(Me.Project.MeasurementSystem = MeasurementSystem.Metric, EngineeringUnits.DeltaDegreesCelsius, EngineeringUnits.DeltaDegreesFahrenheit), EngineeringUnits)
       Me.RemoteTemperatureOffset.Units = UnitsManager.GetUnit(units)
       Me.SensorTemperatureOffset.Units = UnitsManager.GetUnit(units)
       ' The linked objects read Project.MeasurementSystem and Index, so they are created after the
@@ -280,7 +280,7 @@ Namespace Configuration.Bacnet
     Public Overrides Sub ChangeMeasurementSystem(ByVal newSystem As MeasurementSystem)
       MyBase.ChangeMeasurementSystem(newSystem)
       ' Only the two temperature objects change unit. The illuminance object is left unchanged.
-      Dim units As EngineeringUnits = CType(IIf(newSystem = MeasurementSystem.Metric, EngineeringUnits.DEG_CELSIUS, EngineeringUnits.DEG_FAHRENHEIT), EngineeringUnits)
+      Dim units As EngineeringUnits = CType(IIf(newSystem = MeasurementSystem.Metric, EngineeringUnits.DegreesCelsius, EngineeringUnits.DegreesFahrenheit), EngineeringUnits)
       Dim temperatureObjectResource As BacnetMultiSensorTemperatureObjectResource = Me.GetTemperatureObjectResource
       temperatureObjectResource.ObjectUnit.Value = CInt(units)
       temperatureObjectResource.ObjectUnit.Save()

@@ -173,7 +173,7 @@ Namespace Configuration.Bacnet
       UpdateCovIncrementUnit()
     End Sub
     Private Sub UpdateCovIncrementUnit()
-      If ObjectUnit.Value = CDbl(EngineeringUnits.NUMBER) Then
+      If ObjectUnit.Value = CDbl(EngineeringUnits.NoUnits) Then
         'Special case: COV increment unit must always be a NO_UNIT (it can't be fahrenheit or celsius unit)
         CovIncrement.SetBaseUnits(Nothing)
       Else

@@ -67,8 +67,8 @@ Public Class BacnetObjectParametersProperty
         AddNewElement(New StringProperty(Me, "ObjectName", 32))
 
         AddNewElement(New ScalarProperty(Me, "ObjectUnit", ScalarPropertyType.UnsignedInteger8Bits))
-        AddNewElement(New ScalarWithUnitsProperty(Me, "CovPeriod", ScalarPropertyType.UnsignedInteger16Bits, UnitsManager.GetUnit(EngineeringUnits.BACnetTime)))
-        AddNewElement(New ScalarWithUnitsProperty(Me, "CovMinSendTime", ScalarPropertyType.UnsignedInteger16Bits, UnitsManager.GetUnit(EngineeringUnits.BACnetTime)))
+        AddNewElement(New ScalarWithUnitsProperty(Me, "CovPeriod", ScalarPropertyType.UnsignedInteger16Bits, UnitsManager.GetUnit(EngineeringUnits.Seconds)))
+        AddNewElement(New ScalarWithUnitsProperty(Me, "CovMinSendTime", ScalarPropertyType.UnsignedInteger16Bits, UnitsManager.GetUnit(EngineeringUnits.Seconds)))
         AddNewElement(New ScalarWithUnitsProperty(Me, "CovIncrement", ScalarPropertyType.Real32Bits))
         AddNewElement(New ScalarProperty(Me, "ObjectType", ScalarPropertyType.UnsignedInteger8Bits))
         AddNewElement(New BooleanProperty(Me, "Visible"))

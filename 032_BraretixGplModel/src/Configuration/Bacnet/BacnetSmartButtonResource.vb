@@ -97,7 +97,7 @@ Namespace Configuration.Bacnet
             ' value.
             If IsNew Then
                 ' Default based on current measurement system
-                Me.Options.Value(4).Value = (Me.Project.MeasurementSystem = Network.Data.MeasurementSystem.Imperial)
+                Me.Options.Value(4).Value = (Me.Project.MeasurementSystem = Network.Data.MeasurementSystem.US)
                 Me.Save()
             End If
         End Sub
@@ -201,7 +201,7 @@ Namespace Configuration.Bacnet
                 Dim resourceAttribute As ComponentModel.DescriptionAttribute = CType(Attribute.GetCustomAttribute(Me.GetType(), GetType(ComponentModel.DescriptionAttribute), False), ComponentModel.DescriptionAttribute)
                 ' Any measurement system other than Si gets Fahrenheit. Bit 4 of Options is
                 ' instead keyed on Imperial.
-                Dim unit As Network.Data.Units.EngineeringUnits = CType(IIf(Me.Project.MeasurementSystem = Network.Data.MeasurementSystem.Si, Network.Data.Units.EngineeringUnits.DegreesCelsius, Network.Data.Units.EngineeringUnits.DegreesFahrenheit), Network.Data.Units.EngineeringUnits)
+                Dim unit As Network.Data.Units.EngineeringUnits = CType(IIf(Me.Project.MeasurementSystem = Network.Data.MeasurementSystem.Metric, Network.Data.Units.EngineeringUnits.DegreesCelsius, Network.Data.Units.EngineeringUnits.DegreesFahrenheit), Network.Data.Units.EngineeringUnits)
                 temperatureObject = Me.ResourceManager.CreateInactiveResource(GetType(BacnetSmartButtonTemperatureObjectResource), Index)
                 temperatureObject.ObjectName.Value = String.Format("{0} {1} Temp", resourceAttribute.Description, Index + 1)
                 temperatureObject.ObjectUnit.Value = unit
@@ -314,11 +314,11 @@ Namespace Configuration.Bacnet
         Public Overrides Sub ChangeMeasurementSystem(newSystem As Network.Data.MeasurementSystem)
             MyBase.ChangeMeasurementSystem(newSystem)
             ' Default based on current measurement system
-            Me.Options.Value(4).Value = (newSystem = Network.Data.MeasurementSystem.Imperial)
+            Me.Options.Value(4).Value = (newSystem = Network.Data.MeasurementSystem.US)
 
             ' The temperature object's unit is reset together with the option bit so both follow
             ' the new system.
-            Dim unit As Network.Data.Units.EngineeringUnits = CType(IIf(newSystem = Network.Data.MeasurementSystem.Si, Network.Data.Units.EngineeringUnits.DegreesCelsius, Network.Data.Units.EngineeringUnits.DegreesFahrenheit), Network.Data.Units.EngineeringUnits)
+            Dim unit As Network.Data.Units.EngineeringUnits = CType(IIf(newSystem = Network.Data.MeasurementSystem.Metric, Network.Data.Units.EngineeringUnits.DegreesCelsius, Network.Data.Units.EngineeringUnits.DegreesFahrenheit), Network.Data.Units.EngineeringUnits)
             Me.GetTemperatureObjectResource().ObjectUnit.Value = unit
 
             UpdateResourceDrivenUsers()

@@ -90,13 +90,13 @@ Namespace Configuration.Bacnet
             Properties.Add(New ScalarProperty(Me, "ObjectUnit", ScalarPropertyType.UnsignedInteger8Bits))
             Properties.Add(New ScalarWithUnitsProperty(Me, "CovPeriod", ScalarPropertyType.UnsignedInteger16Bits, UnitsManager.GetUnit(EngineeringUnits.Seconds)))
             Properties.Add(New ScalarWithUnitsProperty(Me, "CovMinSendTime", ScalarPropertyType.UnsignedInteger16Bits, UnitsManager.GetUnit(EngineeringUnits.Seconds)))
-            Properties.Add(New ScalarWithUnitsProperty(Me, "CovIncrement", ScalarPropertyType.Real32Bits, UnitsManager.GetUnit(EngineeringUnits.Degrees)))
+            Properties.Add(New ScalarWithUnitsProperty(Me, "CovIncrement", ScalarPropertyType.Real32Bits, UnitsManager.GetUnit(EngineeringUnits.DegreesAngular)))
             Properties.Add(New ScalarProperty(Me, "ObjectType", ScalarPropertyType.UnsignedInteger8Bits))
             Properties.Add(New BooleanProperty(Me, "Visible"))
 
             ' Degrees is the default unit here. UpdateCovIncrementUnit later turns ObjectUnit into
             ' CovIncrement's base unit.
-            ObjectUnit.Value = CDbl(EngineeringUnits.Degrees)
+            ObjectUnit.Value = CDbl(EngineeringUnits.DegreesAngular)
             ' Only Visible is excluded from the binary stream. The other properties keep the
             ' default inclusion.
             Visible.IncludeInBinaryStream = False

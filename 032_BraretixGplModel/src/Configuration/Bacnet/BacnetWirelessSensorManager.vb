@@ -179,7 +179,7 @@ Namespace Configuration.Bacnet
                     ' also get their base units and AutoConvert refreshed on every call.
                     If TypeOf prop Is ScalarWithUnitsProperty Then
                         Dim baseUnits As Unit
-                        If resource.ResourceManager.Project.MeasurementSystem = MeasurementSystem.SI Then
+                        If resource.ResourceManager.Project.MeasurementSystem = MeasurementSystem.Metric Then
                             ' Enum.Parse receives the UnitId number as text, which it accepts as a
                             ' numeric value. The base unit comes from the group of the definition
                             ' unit, picked by the project's measurement system, not from the unit

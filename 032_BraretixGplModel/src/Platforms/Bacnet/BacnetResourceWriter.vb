@@ -75,7 +75,7 @@ Namespace Platforms.Bacnet
                 Me.Writer.WriteElementString("BacProp", String.Empty)
                 ' Temperature units follow the project measurement system, not the unit stored on
                 ' the object.
-                If resource.Project.MeasurementSystem = MeasurementSystem.Imperial Then
+                If resource.Project.MeasurementSystem = MeasurementSystem.US Then
                     Me.WriteResourceFormat(New EngineeringUnitsFormat(Units.EngineeringUnits.TemperatureInFahrenheit))
                 Else
                     Me.WriteResourceFormat(New EngineeringUnitsFormat(Units.EngineeringUnits.TemperatureInCelsius))
@@ -245,7 +245,7 @@ Namespace Platforms.Bacnet
             Me.Writer.WriteElementString("Name", resource.GetTemperatureObjectResource.ObjectName.Value)
             Me.Writer.WriteElementString("Index", CStr(resource.GetTemperatureObjectResource.GetObjectIdentifier.InstanceId))
             Me.Writer.WriteElementString("BacProp", String.Empty)
-            If resource.Project.MeasurementSystem = MeasurementSystem.Imperial Then
+            If resource.Project.MeasurementSystem = MeasurementSystem.US Then
                 Me.WriteResourceFormat(New EngineeringUnitsFormat(Units.EngineeringUnits.TemperatureInFahrenheit))
             Else
                 Me.WriteResourceFormat(New EngineeringUnitsFormat(Units.EngineeringUnits.TemperatureInCelsius))
@@ -267,7 +267,7 @@ Namespace Platforms.Bacnet
             Me.Writer.WriteElementString("Name", resource.GetRemoteTemperatureObjectResource.ObjectName.Value)
             Me.Writer.WriteElementString("Index", CStr(resource.GetRemoteTemperatureObjectResource.GetObjectIdentifier.InstanceId))
             Me.Writer.WriteElementString("BacProp", String.Empty)
-            If resource.Project.MeasurementSystem = MeasurementSystem.Imperial Then
+            If resource.Project.MeasurementSystem = MeasurementSystem.US Then
                 Me.WriteResourceFormat(New EngineeringUnitsFormat(Units.EngineeringUnits.TemperatureInFahrenheit))
             Else
                 Me.WriteResourceFormat(New EngineeringUnitsFormat(Units.EngineeringUnits.TemperatureInCelsius))

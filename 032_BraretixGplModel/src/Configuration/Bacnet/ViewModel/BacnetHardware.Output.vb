@@ -496,7 +496,7 @@ Namespace Configuration.Bacnet.ViewModel
                         props.Remove(Me.Default)
 
                         props.ForEach(Sub(prop)
-                                          prop.SetBaseUnits(UnitsManager.GetUnit(EngineeringUnits.Milliamps))
+                                          prop.SetBaseUnits(UnitsManager.GetUnit(EngineeringUnits.Milliamperes))
                                       End Sub)
                         props.ForEach(Sub(prop)
                                           prop.AddAttribute(New RangeAttribute(0, 20))

@@ -347,11 +347,11 @@ Namespace Configuration.Bacnet.ViewModel
 
                 Select Case SignalType.Value
                     Case InputSignalType.Current0To20Milliamps
-                        unit = UnitsManager.GetUnit(EngineeringUnits.MilliAmpere)
+                        unit = UnitsManager.GetUnit(EngineeringUnits.Milliamperes)
                     Case InputSignalType.Resistance
-                        unit = UnitsManager.GetUnit(EngineeringUnits.Ohm)
+                        unit = UnitsManager.GetUnit(EngineeringUnits.Ohms)
                     Case InputSignalType.Voltage0To10Volts, InputSignalType.Voltage0To5Volts
-                        unit = UnitsManager.GetUnit(EngineeringUnits.Volt)
+                        unit = UnitsManager.GetUnit(EngineeringUnits.Volts)
                     Case Else
                         unit = UnitsManager.GetUnit(EngineeringUnits.None)
                 End Select
@@ -438,9 +438,9 @@ Namespace Configuration.Bacnet.ViewModel
             AddViewModelPropertyWithReference(bacnetInput.ThermistorType, New GenericProperty(Of Integer)(Me, "ThermistorType"))
             ' The signal settings start in ohms; UpdateSignalUnitsAndRanges replaces the unit to
             ' suit the signal type.
-            AddViewModelPropertyWithReference(bacnetInput.SignalOffset, New PropertyWithUnits(Of Single)(Me, "SignalOffset", EngineeringUnits.Ohm))
-            AddViewModelPropertyWithReference(bacnetInput.SignalLowLimit, New PropertyWithUnits(Of Single)(Me, "SignalLowLimit", EngineeringUnits.Ohm))
-            AddViewModelPropertyWithReference(bacnetInput.SignalHighLimit, New PropertyWithUnits(Of Single)(Me, "SignalHighLimit", EngineeringUnits.Ohm))
+            AddViewModelPropertyWithReference(bacnetInput.SignalOffset, New PropertyWithUnits(Of Single)(Me, "SignalOffset", EngineeringUnits.Ohms))
+            AddViewModelPropertyWithReference(bacnetInput.SignalLowLimit, New PropertyWithUnits(Of Single)(Me, "SignalLowLimit", EngineeringUnits.Ohms))
+            AddViewModelPropertyWithReference(bacnetInput.SignalHighLimit, New PropertyWithUnits(Of Single)(Me, "SignalHighLimit", EngineeringUnits.Ohms))
             AddViewModelPropertyWithReference(bacnetInput.ObjectUnit, New GenericProperty(Of EngineeringUnits)(Me, "ObjectUnit"))
 
             AddProperty(New CustomGenericProperty(Of String)(Me, "ReportableType", AddressOf GetFormattedObjectType))
@@ -487,14 +487,14 @@ Namespace Configuration.Bacnet.ViewModel
                 Dim measureValue As EngineeringUnitsFormat
 
                 If (newSystem = MeasurementSystem.Metric) Then
-                    measureValue = New EngineeringUnitsFormat(EngineeringUnits.Celsius)
+                    measureValue = New EngineeringUnitsFormat(EngineeringUnits.DegreesCelsius)
                 Else
                     ' A setpoint offset is a difference from a setpoint, so imperial projects use
                     ' delta Fahrenheit for it. A thermistor reads an absolute temperature and uses
                     ' Fahrenheit. Metric projects use Celsius for both.
                     measureValue = If(SignalInterpretation.Value = InputSignalInterpretation.SetpointOffset,
-                                      New EngineeringUnitsFormat(EngineeringUnits.DeltaFahrenheit),
-                                      New EngineeringUnitsFormat(EngineeringUnits.Fahrenheit))
+                                      New EngineeringUnitsFormat(EngineeringUnits.DeltaDegreesFahrenheit),
+                                      New EngineeringUnitsFormat(EngineeringUnits.DegreesFahrenheit))
                 End If
 
                 ObjectUnit.Value = measureValue.Units.Id
@@ -894,9 +894,9 @@ Namespace Configuration.Bacnet.ViewModel
 
             Dim currentValueUnit As Unit
             If (String.Equals(thermistor.Degrees, "C", StringComparison.InvariantCultureIgnoreCase)) Then
-                currentValueUnit = UnitsManager.GetUnit(EngineeringUnits.Celsius)
+                currentValueUnit = UnitsManager.GetUnit(EngineeringUnits.DegreesCelsius)
             ElseIf (String.Equals(thermistor.Degrees, "F", StringComparison.InvariantCultureIgnoreCase)) Then
-                currentValueUnit = UnitsManager.GetUnit(EngineeringUnits.Fahrenheit)
+                currentValueUnit = UnitsManager.GetUnit(EngineeringUnits.DegreesFahrenheit)
             Else
                 Throw New NotSupportedException(String.Format("{0} is not a supported degrees value for thermistor type id {1} in definition file.", thermistor.Degrees, ThermistorType.Value))
             End If
@@ -905,9 +905,9 @@ Namespace Configuration.Bacnet.ViewModel
             ' Thermistor outputs are converted from the definition's degree scale to the
             ' project's. Without a resource manager, Celsius is used.
             If (ModelResource.ResourceManager Is Nothing OrElse ModelResource.ResourceManager.Project.MeasurementSystem = MeasurementSystem.Metric) Then
-                targetUnit = UnitsManager.GetUnit(EngineeringUnits.Celsius)
+                targetUnit = UnitsManager.GetUnit(EngineeringUnits.DegreesCelsius)
             Else
-                targetUnit = UnitsManager.GetUnit(EngineeringUnits.Fahrenheit)
+                targetUnit = UnitsManager.GetUnit(EngineeringUnits.DegreesFahrenheit)
             End If
 
             ' Only as many points as both tables hold are copied, so a longer definition is cut at
@@ -1134,12 +1134,12 @@ Namespace Configuration.Bacnet.ViewModel
                     Select Case SignalInterpretation.Value
                         Case InputSignalInterpretation.Thermistor
                             Select Case ObjectUnit.Value
-                                Case EngineeringUnits.Celsius
+                                Case EngineeringUnits.DegreesCelsius
                                     Offset.SetBaseUnits(UnitsManager.GetUnit(EngineeringUnits.DeltaDegreesCelsius))
-                                Case EngineeringUnits.Fahrenheit
-                                    Offset.SetBaseUnits(UnitsManager.GetUnit(EngineeringUnits.DeltaFahrenheit))
-                                Case EngineeringUnits.Kelvin
-                                    Offset.SetBaseUnits(UnitsManager.GetUnit(EngineeringUnits.DeltaKelvin))
+                                Case EngineeringUnits.DegreesFahrenheit
+                                    Offset.SetBaseUnits(UnitsManager.GetUnit(EngineeringUnits.DeltaDegreesFahrenheit))
+                                Case EngineeringUnits.DegreesKelvin
+                                    Offset.SetBaseUnits(UnitsManager.GetUnit(EngineeringUnits.DeltaDegreesKelvin))
                                 Case Else
                                     Offset.SetBaseUnits(UnitFromObject)
                             End Select

@@ -114,7 +114,7 @@ Namespace Configuration.Bacnet.ViewModel
                     Dim baseUnit As Unit = UnitsManager.GetUnit([Enum].Parse(GetType(EngineeringUnits), info.BaseUnitId))
                     Dim targetUnit As Unit
 
-                    If projectMeasurementSystem = MeasurementSystem.Si Then
+                    If projectMeasurementSystem = MeasurementSystem.Metric Then
                         targetUnit = UnitsManager.GetUnit([Enum].Parse(GetType(EngineeringUnits), info.UnitId)).Group.BaseSiUnit
                     Else
                         targetUnit = UnitsManager.GetUnit([Enum].Parse(GetType(EngineeringUnits), info.UnitId)).Group.BaseUsUnit

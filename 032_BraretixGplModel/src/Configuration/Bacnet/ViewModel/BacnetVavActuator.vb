@@ -168,8 +168,8 @@ Namespace Configuration.Bacnet.ViewModel
             AddViewModelPropertyWithReference(parent.ActuatorSetpoint.ObjectName, New GenericProperty(Of String)(Me, "ObjectName"))
             ' Because these come from parent.ActuatorSetpoint, edits here read and write the
             ' actuator's setpoint settings.
-            AddViewModelPropertyWithReference(parent.ActuatorSetpoint.CovMinSendTime, New PropertyWithUnits(Of Integer)(Me, "CovMinSendTime", UnitsManager.GetUnit(EngineeringUnits.sec)))
-            AddViewModelPropertyWithReference(parent.ActuatorSetpoint.CovPeriod, New PropertyWithUnits(Of Integer)(Me, "CovPeriod", UnitsManager.GetUnit(EngineeringUnits.sec)))
+            AddViewModelPropertyWithReference(parent.ActuatorSetpoint.CovMinSendTime, New PropertyWithUnits(Of Integer)(Me, "CovMinSendTime", UnitsManager.GetUnit(EngineeringUnits.Seconds)))
+            AddViewModelPropertyWithReference(parent.ActuatorSetpoint.CovPeriod, New PropertyWithUnits(Of Integer)(Me, "CovPeriod", UnitsManager.GetUnit(EngineeringUnits.Seconds)))
             ' Percent is only the starting base unit. UpdateUnits replaces it with the unit from
             ' ObjectUnit.
             AddViewModelPropertyWithReference(parent.ActuatorSetpoint.CovIncrement, (New PropertyWithUnits(Of Single)(Me, "CovIncrement", EngineeringUnits.Percent)))
@@ -370,8 +370,8 @@ Namespace Configuration.Bacnet.ViewModel
             AddViewModelPropertyWithReference(parent.ActuatorPosition.ObjectName, (New GenericProperty(Of String)(Me, "ObjectName")))
             ' Because these come from parent.ActuatorPosition, edits here read and write the
             ' actuator's position settings.
-            AddViewModelPropertyWithReference(parent.ActuatorPosition.CovMinSendTime, (New PropertyWithUnits(Of Integer)(Me, "CovMinSendTime", UnitsManager.GetUnit(EngineeringUnits.sec))))
-            AddViewModelPropertyWithReference(parent.ActuatorPosition.CovPeriod, (New PropertyWithUnits(Of Integer)(Me, "CovPeriod", UnitsManager.GetUnit(EngineeringUnits.sec))))
+            AddViewModelPropertyWithReference(parent.ActuatorPosition.CovMinSendTime, (New PropertyWithUnits(Of Integer)(Me, "CovMinSendTime", UnitsManager.GetUnit(EngineeringUnits.Seconds))))
+            AddViewModelPropertyWithReference(parent.ActuatorPosition.CovPeriod, (New PropertyWithUnits(Of Integer)(Me, "CovPeriod", UnitsManager.GetUnit(EngineeringUnits.Seconds))))
             ' Percent is only the starting base unit. UpdateUnits replaces it with the unit from
             ' ObjectUnit.
             AddViewModelPropertyWithReference(parent.ActuatorPosition.CovIncrement, (New PropertyWithUnits(Of Single)(Me, "CovIncrement", EngineeringUnits.Percent)))

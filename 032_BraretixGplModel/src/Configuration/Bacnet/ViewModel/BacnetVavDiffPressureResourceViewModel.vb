@@ -141,10 +141,10 @@ Namespace Configuration.Bacnet.ViewModel
             Dim block As BacnetVavDiffPressureResource = CType(ModelResource, BacnetVavDiffPressureResource)
 
             'COV properties
-            AddViewModelPropertyWithReference(block.CovMinSendTime, New PropertyWithUnits(Of Integer)(Me, "CovMinSendTime", UnitsManager.GetUnit(EngineeringUnits.sec)))
+            AddViewModelPropertyWithReference(block.CovMinSendTime, New PropertyWithUnits(Of Integer)(Me, "CovMinSendTime", UnitsManager.GetUnit(EngineeringUnits.Seconds)))
             ' COV times are bound with seconds as their unit. FreezeUnits below keeps that unit
             ' from changing.
-            AddViewModelPropertyWithReference(block.CovPeriod, New PropertyWithUnits(Of Integer)(Me, "CovPeriod", UnitsManager.GetUnit(EngineeringUnits.sec)))
+            AddViewModelPropertyWithReference(block.CovPeriod, New PropertyWithUnits(Of Integer)(Me, "CovPeriod", UnitsManager.GetUnit(EngineeringUnits.Seconds)))
             ' No unit is given here. UpdateUnits at the end assigns the unit taken from
             ' ObjectUnit.
             AddViewModelPropertyWithReference(block.CovIncrement, New PropertyWithUnits(Of Single)(Me, "CovIncrement"))

@@ -210,7 +210,7 @@ Public MustInherit Class BacnetWirelessInputResourceViewModel
 
         Dim tmp As Units.Unit = Units.UnitsManager.GetUnit([Enum].Parse(GetType(Units.EngineeringUnits), propertyInfo.UnitId))
 
-        Dim unitToChange As Units.Unit = If(ViewModelManager.Project.MeasurementSystem = MeasurementSystem.SI,
+        Dim unitToChange As Units.Unit = If(ViewModelManager.Project.MeasurementSystem = MeasurementSystem.Metric,
                                             Units.UnitsManager.GetUnit([Enum].Parse(GetType(Units.EngineeringUnits), propertyInfo.UnitId)).Group.BaseSiUnit,
                                             Units.UnitsManager.GetUnit([Enum].Parse(GetType(Units.EngineeringUnits), propertyInfo.UnitId)).Group.BaseUsUnit)
 
