@@ -131,6 +131,9 @@ Public Enum ReferenceAnalysisScope
    ''' </summary>
    ''' ----------------------------------------------------------
    FirstRef
+
+   ''' <summary> The scan scope collects every reference, as Global does. </summary>
+   AllRefs = [Global]
 End Enum
 
 ''' =======================================================================

@@ -490,7 +490,7 @@ Public Class Project
       For Each shapeObj As Shapes.Shape In GetShapesOfType(GetType(Block), True, True)
         Dim b As Block = CType(shapeObj, Block)
 
-        If Not TypeOf b Is UnknownBlock AndAlso b.Category >= SoftwareCategory.Client AndAlso
+        If Not TypeOf b Is UnknownBlock AndAlso b.Category >= BlockCategory.User AndAlso
           Not assemblyList.Contains(shapeObj.GetType().Assembly) Then
           assemblyList.Add(shapeObj.GetType().Assembly)
         End If
@@ -875,9 +875,9 @@ Public Class Project
   End Function
 
   Private Shared Function ResolveProjectStream(project As Project, stream As Stream, platform As Platform) As Object
-    Dim mode As ProjectResolutionContextInjectionMode = ProjectResolutionContextInjectionMonitor.GetCurrentContextResolutionMode()
+    Dim mode As ProjectResolutionMode = ProjectResolutionContextInjectionMonitor.GetCurrentContextResolutionMode()
 
-    If Not mode = ProjectResolutionContextInjectionMode.None Then
+    If Not mode = ProjectResolutionMode.NoResolution Then
       Dim cancelArgs As New CancelEventArgs(False)
 
       If project.MissingReferenceList.Count > 0 Then

@@ -53,7 +53,7 @@ Partial Public Class CommonIResourceReferrerReferenceAnalysisHandler
                 ' is stored in the reference info as Value.
                 For Each referredResource In resourceReferrer.GetReferredResources()
                     '' If we want all references or we find a reference
-                    If (result.Query.Options.Scope = ReferenceScope.All OrElse Not match) Then
+                    If (result.Query.Options.Scope = ReferenceAnalysisScope.Global OrElse Not match) Then
                         '' Check if we found resource.
                         If (analysedObjects.Contains(referredResource.Key) AndAlso
                            resourceReferrer IsNot referenceable) Then
@@ -106,7 +106,7 @@ Partial Public Class CommonVariableReferenceAnalysisHandler
                         Dim outgoingBindings = GetBindings(analyzer.Project, deviceProperty)
 
                         '' If we want all references or we find a reference
-                        If ((match = False OrElse result.Query.Options.Scope = ReferenceScope.All) AndAlso
+                        If ((match = False OrElse result.Query.Options.Scope = ReferenceAnalysisScope.Global) AndAlso
                            outgoingBindings.Count > 0) Then
                             '' Get all bindings on that property.
                             For Each b In outgoingBindings
@@ -166,13 +166,13 @@ Public Class CommonILimitedResourceReferenceAnalysisHandler
         ' not match.
         If (m_ILimitedResourceTypes.Contains(referenceable.GetType())) Then
             For Each doc In analyzer.Project.Documents
-                If (match = False OrElse result.Query.Options.Scope = ReferenceScope.All) Then
+                If (match = False OrElse result.Query.Options.Scope = ReferenceAnalysisScope.Global) Then
                     If (TypeOf doc Is DrawingDocument) Then
                         For Each shape In CType(doc, DrawingDocument).Shapes
                             Dim imbu As Shapes.Blocks.ILimitedResource
 
                             imbu = TryCast(shape, Shapes.Blocks.ILimitedResource)
-                            If (match = False OrElse result.Query.Options.Scope = ReferenceScope.All) Then
+                            If (match = False OrElse result.Query.Options.Scope = ReferenceAnalysisScope.Global) Then
                                 ' The cast requires every listed type to be a ResourceUsageInfo,
                                 ' otherwise InvalidCastException.
                                 If (imbu IsNot Nothing AndAlso imbu.ResourceType Is referenceable.GetType() AndAlso imbu.Index = CType(referenceable, Configuration.ResourceUsageInfo).Index) Then

@@ -6,5 +6,6 @@ Public Enum BindingUpdateDirection
     None = 0
     SourceFromTarget = 1
     TargetFromSource = 2
+    BindingSourceToTarget = TargetFromSource
 End Enum
 End Namespace

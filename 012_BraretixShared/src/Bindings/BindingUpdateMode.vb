@@ -7,5 +7,7 @@ Public Enum BindingUpdateMode
     None = 0
     OnSourceChange = 1
     OnTargetChange = 2
+    ''' <summary> The mode a new binding gets: update on source changes. </summary>
+    [Default] = OnSourceChange
 End Enum
 End Namespace

@@ -30,14 +30,32 @@ Namespace Properties
         Implements IPropertyValidationHandler
         Implements IOwnedObject, Braretix.Shared.ObjectRead.IReadableObject, Braretix.Shared.ObjectWrite.IWritableObject
 
+        <NonSerialized()>
+        Private m_Owner As Object
+
         ''' <summary>
-        ''' The object owning this component; Nothing unless a derived class knows it.
+        ''' The object owning this component; Nothing unless it was set by SetOwner or a derived
+        ''' class knows it.
         ''' </summary>
         Protected Overridable ReadOnly Property IOwnedObject_Owner As Object Implements IOwnedObject.Owner
             Get
-                Return Nothing
+                Return m_Owner
             End Get
         End Property
+
+        ''' <summary>
+        ''' The object owning this component, as set by SetOwner.
+        ''' </summary>
+        <Browsable(False)>
+        Public ReadOnly Property Owner As Object
+            Get
+                Return m_Owner
+            End Get
+        End Property
+
+        Public Sub SetOwner(ByVal owner As Object)
+            m_Owner = owner
+        End Sub
 
 #Region " ICustomTypeDescriptor "
 
@@ -426,11 +444,25 @@ Namespace Properties
         End Sub
 
         Protected Overridable Sub BeginCopyFrom(source As Component)
+            Me.m_InCopy = True
             ' Disable the validators in the component.
             Me.m_PropertyValidatorsEnabled = False
         End Sub
 
+        <NonSerialized()>
+        Private m_InCopy As Boolean
+
+        ''' <summary>
+        ''' True while values are being copied into this component by CopyTo.
+        ''' </summary>
+        Protected ReadOnly Property InCopy As Boolean
+            Get
+                Return Me.m_InCopy
+            End Get
+        End Property
+
         Protected Overridable Sub EndCopyFrom(source As Component)
+            Me.m_InCopy = False
             ' Leaves validators off when the target is still being deserialized, because
             ' OnDeserializationProcessCompleted turns them back on later.
             If Me.InDeserializationProcess Then Exit Sub

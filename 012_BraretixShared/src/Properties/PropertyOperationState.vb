@@ -39,6 +39,19 @@ Namespace Properties
     ReadWrite
     Hidden
     View
+    ''' <summary>
+    ''' States the model's resources and variables name when they set a property's operational state.
+    ''' </summary>
+    Enabled
+    Disabled
+    AutoSet
+    NonConfigurable
+    Enabled_SetValueAllowed
+    NotOperational
+    Writable
+    NoAccess
+    AlwaysReadOnly
+    NotStarted
   End Enum
 #End Region
 

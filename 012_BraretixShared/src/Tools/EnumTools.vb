@@ -207,6 +207,18 @@ Namespace Tools
             Return System.Collections.Comparer.Default.Compare(member1.Order, member2.Order)
         End Function
 
+
+        ''' <summary>
+        ''' Gets the attributes of a given type put on the member of an enumeration holding a value.
+        ''' </summary>
+        ''' <returns>The attributes found; an empty array when the value names no member.</returns>
+        Public Shared Function GetEnumMemberAttributes(Of T As Attribute)(ByVal enumType As Type, ByVal value As Object) As T()
+            Dim memberName As String = [Enum].GetName(enumType, value)
+            If memberName Is Nothing Then Return New T() {}
+            Dim field As Reflection.FieldInfo = enumType.GetField(memberName)
+            Return field.GetCustomAttributes(GetType(T), False).Cast(Of T)().ToArray()
+        End Function
+
 #End Region
 
     End Class

@@ -206,6 +206,18 @@ Namespace Tools
             Return True
         End Function
 
+
+        ''' <summary>
+        ''' Loads an image file into a new bitmap of the given size; the file is not kept open.
+        ''' </summary>
+        Public Shared Function GetBitmapFromFile(ByVal filePath As String, ByVal width As Integer, ByVal height As Integer) As Bitmap
+            Using stream As New MemoryStream(File.ReadAllBytes(filePath))
+                Using img As Image = Image.FromStream(stream)
+                    Return New Bitmap(img, New Size(width, height))
+                End Using
+            End Using
+        End Function
+
 #End Region
 
     End Class

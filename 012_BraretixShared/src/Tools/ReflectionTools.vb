@@ -208,5 +208,16 @@ Namespace Tools
             End Try
         End Function
 
+
+        ''' <summary>
+        ''' The default value of a type: a zeroed instance for value types, Nothing otherwise.
+        ''' </summary>
+        Public Shared Function GetTypeDefault(ByVal type As Type) As Object
+            If type IsNot Nothing AndAlso type.IsValueType Then
+                Return Activator.CreateInstance(type)
+            End If
+            Return Nothing
+        End Function
+
     End Class
 End Namespace

@@ -300,6 +300,18 @@ Namespace Xml
       End Using
     End Function
 
+
+    ''' <summary>
+    ''' Imports a node, with its content, into the document of the target node and appends it
+    ''' there.
+    ''' </summary>
+    ''' <returns>The copy appended to the target node.</returns>
+    Public Shared Function ImportNodeIntoNode(ByVal sourceNode As XmlNode, ByVal targetNode As XmlNode) As XmlNode
+      Dim targetDocument As XmlDocument = If(TypeOf targetNode Is XmlDocument, DirectCast(targetNode, XmlDocument), targetNode.OwnerDocument)
+      Dim importedNode As XmlNode = targetDocument.ImportNode(sourceNode, True)
+      Return targetNode.AppendChild(importedNode)
+    End Function
+
   End Class
 
   ''' <summary>

@@ -121,7 +121,7 @@ Namespace Configuration
     Private Sub OnResourceAdded(sender As Object, e As ResourceEventArgs) Handles m_ResourceManager.ResourceAdded
       ' Only manual additions that pass the predicate invalidate the cache; additions in other
       ' contexts are ignored.
-      If e.Context = ResourceEventArgs.ResourceContext.Manual AndAlso ShouldResolveResource(e.Resource) Then
+      If e.Context = ResourceEventContext.ResourceCollection AndAlso ShouldResolveResource(e.Resource) Then
         SetDirty()
       End If
     End Sub
@@ -131,7 +131,7 @@ Namespace Configuration
     ''' <param name="sender">Resource manager.</param>
     ''' <param name="e">Resource event argument.</param>
     Private Sub OnResourceRemoved(sender As Object, e As ResourceEventArgs) Handles m_ResourceManager.ResourceRemoved
-      If e.Context = ResourceEventArgs.ResourceContext.Manual Then
+      If e.Context = ResourceEventContext.ResourceCollection Then
         ' Removal edits the cached list in place without marking it dirty. That list may be the
         ' one already returned from Resources.
         m_ResolvedResources.Remove(e.Resource)

@@ -490,7 +490,7 @@ Namespace Configuration
       For Each info As ResourceUsageInfo In UsedResources
         If type.IsAssignableFrom(info.GetType()) Then
           If info.Active OrElse includeInactiveResources Then
-            outputList.Add(info)
+            outputList.Add(CType(CObj(info), T))
           End If
         End If
       Next

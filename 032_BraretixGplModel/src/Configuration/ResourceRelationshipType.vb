@@ -9,5 +9,8 @@ Public Enum ResourceRelationshipType
     Association
     SingleOwnership
     MutualOwnership
+    ''' <summary> No relationship: any relation of this type is allowed. </summary>
+    None = -1
+    AssociationRelation = Association
 End Enum
 End Namespace

@@ -334,7 +334,7 @@ Namespace Configuration
         Private Sub OnResourceAdded(sender As Object, e As ResourceEventArgs) Handles m_ResourceManager.ResourceAdded
             ' Only runtime additions are handled; resources added in any other context are never
             ' observed by this path.
-            If e.Context <> Gpl.ResourceContext.Runtime Then
+            If e.Context <> ResourceEventContext.ResourceCollection Then
                 Return
             End If
 
@@ -372,7 +372,7 @@ Namespace Configuration
         End Sub
 
         Private Sub OnResourceRemoved(sender As Object, e As ResourceEventArgs) Handles m_ResourceManager.ResourceRemoved
-            If e.Context <> Gpl.ResourceContext.Runtime Then
+            If e.Context <> ResourceEventContext.ResourceCollection Then
                 Return
             End If
 
