@@ -1,7 +1,7 @@
 Imports System.Drawing
 
 Public Class GeneralSettings
-    Private Sub New()
+    Protected Sub New()
         ' prevent the object from being instatiated
     End Sub
 

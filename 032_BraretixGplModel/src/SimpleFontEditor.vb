@@ -42,7 +42,7 @@ Public Class SimpleFontConverter
 
         Dim subProperties As New List(Of System.ComponentModel.PropertyDescriptor)
         Dim prop As System.ComponentModel.PropertyDescriptor
-        For Each prop In ComponentModel.TypeDescriptor.GetProperties(GetType(Font), attributes)
+        For Each prop In System.ComponentModel.TypeDescriptor.GetProperties(GetType(Font), attributes)
             Select Case prop.Name
                 Case "Name", "Size", "Bold", "Underline", "Strikeout", "Italic"
                     subProperties.Add(prop)
@@ -50,7 +50,7 @@ Public Class SimpleFontConverter
         Next prop
 
         ' Sort with a name list fixes this display order rather than alphabetical order.
-        Return New ComponentModel.PropertyDescriptorCollection(subProperties.ToArray).Sort(New String() {"Name", "Size", "Bold", "Italic", "Underline", "Strikeout"})
+        Return New System.ComponentModel.PropertyDescriptorCollection(subProperties.ToArray).Sort(New String() {"Name", "Size", "Bold", "Italic", "Underline", "Strikeout"})
     End Function
 
     Public Overrides Function CreateInstance(ByVal context As System.ComponentModel.ITypeDescriptorContext, _

@@ -10,5 +10,10 @@ Namespace Collections
         ReadOnly Property OwningNode As ITreeNode(Of T)
         ReadOnly Property OwningTree As ITree(Of T)
 
+        ''' <summary> Whether added or renamed nodes are kept uniquely named. </summary>
+        Property EnsureNamesUnique As Boolean
+        ''' <summary> The text put between a name and the number that makes it unique. </summary>
+        Property UniqueNameNumberSeparator As String
+
     End Interface
 End Namespace

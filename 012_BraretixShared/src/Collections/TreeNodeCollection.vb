@@ -8,6 +8,12 @@ Namespace Collections
 
         Private m_Owner As ITreeNodeContainer(Of T)
 
+        ''' <summary>
+        ''' Kept for the owner's settings; nodes of this plain list carry no name to make unique.
+        ''' </summary>
+        Public Property EnsureNamesUnique As Boolean Implements ITreeNodeCollection(Of T).EnsureNamesUnique
+        Public Property UniqueNameNumberSeparator As String = " " Implements ITreeNodeCollection(Of T).UniqueNameNumberSeparator
+
         Public ReadOnly Property Owner As ITreeNodeContainer(Of T) Implements ITreeNodeCollection(Of T).Owner
             Get
                 Return m_Owner

@@ -84,6 +84,10 @@ Namespace ComponentModel
 
         End Sub
 
+        Public Shared Function GetProperties(obj As Object) As PropertyDescriptorCollection
+            Return GetProperties(obj, New Attribute() {})
+        End Function
+
         Public Shared Function GetProperties(obj As Object, attributes() As Attribute) As PropertyDescriptorCollection
             ' True skips custom type descriptors, so this can be called from an object's own
             ' ICustomTypeDescriptor.GetProperties without recursing.

@@ -337,6 +337,10 @@ Namespace Properties
             Return Me.Members.IndexOf(prop)
         End Function
 
+        Public Sub RemoveProperty(ByVal prop As ObjectProperty)
+            Me.Members.Remove(prop)
+        End Sub
+
         Private Overloads Function GetAttributes() As System.ComponentModel.AttributeCollection Implements System.ComponentModel.ICustomTypeDescriptor.GetAttributes
             Return TypeDescriptor.GetAttributes(Me, True)
         End Function

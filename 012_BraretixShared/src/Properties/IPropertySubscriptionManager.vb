@@ -6,6 +6,9 @@ Namespace Properties
 
 		Property Enabled As Boolean
 
+		''' <summary> Called once by the creator, after Enabled is set. </summary>
+		Sub Initialize()
+
 		Sub Subscribe(ByVal prop As ObjectProperty, ByVal subscriber As ISubscriber)
 		Sub Unsubscribe(ByVal prop As ObjectProperty, ByVal subscriber As ISubscriber)
 		Function HasSubscribers(ByVal prop As ObjectProperty) As Object

@@ -22,6 +22,20 @@ Namespace Properties
       End Get
     End Property
 
+    ''' <summary> True when a binding writes into this property. </summary>
+    Public ReadOnly Property HasIncomingBinding As Boolean
+      Get
+        Return Me.IsBound
+      End Get
+    End Property
+
+    ''' <summary> The binding writing into this property, or Nothing. </summary>
+    Public ReadOnly Property IncomingBinding As IBinding
+      Get
+        Return Me.Binding
+      End Get
+    End Property
+
     Private ReadOnly Property IBindingTarget_ValueType As Type Implements IBindingTarget.ValueType
       Get
         Return Me.ValueType

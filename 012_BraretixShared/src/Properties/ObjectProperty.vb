@@ -248,7 +248,7 @@ Namespace Properties
 
 #Region " Private Methods "
 
-    Protected Overridable Sub OnValueChanging(ByVal e As PropertyValueChangingEventArgs)
+    Public Overridable Sub OnValueChanging(ByVal e As PropertyValueChangingEventArgs)
       ' While suspended, neither the owner nor the listeners are told, and e.Cancel is left as it
       ' was, so the change goes ahead.
       If (m_EventsSuspended) Then Return

@@ -35,6 +35,12 @@ Namespace Properties
             End Set
         End Property
 
+        ''' <summary>
+        ''' The text put between a name and the number added to make it unique ("Layer 2" with the
+        ''' default space, "Layer2" with an empty separator).
+        ''' </summary>
+        Public Property UniqueNameNumberSeparator As String = " "
+
 #End Region
 
 
@@ -304,7 +310,7 @@ Namespace Properties
             Do
                 nameAlreadyExist = Me.Any(Function(element) String.Equals(element.Name, finalName, StringComparison.InvariantCultureIgnoreCase))
                 If nameAlreadyExist Then
-                    finalName = $"{baseName} {suffix}"
+                    finalName = $"{baseName}{UniqueNameNumberSeparator}{suffix}"
                     suffix += 1
                 End If
             Loop While nameAlreadyExist

@@ -20,13 +20,28 @@ Namespace Properties
         ''' The group without a name is placed first.
         ''' </remarks>
         Public Shared Function GetPropertyGroups(ByVal container As IObjectPropertyContainer) As PropertyGroupCollection
+            Return GetPropertyGroups(container, False)
+        End Function
+
+        ''' <summary>
+        ''' As <see cref="GetPropertyGroups(IObjectPropertyContainer)"/>; when the container is a
+        ''' property merged in its parent, its properties without a category take the category of
+        ''' the container property, so they join its group in the parent.
+        ''' </summary>
+        Public Shared Function GetPropertyGroups(ByVal container As IObjectPropertyContainer, ByVal mergeInParent As Boolean) As PropertyGroupCollection
+            Dim parentCategory As String = String.Empty
+            If mergeInParent AndAlso TypeOf container Is ObjectProperty Then
+                Dim parentCatAttrib As System.ComponentModel.CategoryAttribute = DirectCast(container, ObjectProperty).GetAttribute(GetType(System.ComponentModel.CategoryAttribute), True)
+                If parentCatAttrib IsNot Nothing Then parentCategory = parentCatAttrib.Category
+            End If
+
             ' Keys are lower-cased, so categories that differ only in case share one group. That
             ' group takes its name from the first property seen with the category.
             Dim groupHash As New Dictionary(Of String, PropertyGroup)
             Dim value As New PropertyGroupCollection
 
             For Each prop As ObjectProperty In container.Properties
-                Dim category As String = String.Empty
+                Dim category As String = parentCategory
                 Dim catAttrib As System.ComponentModel.CategoryAttribute = prop.GetAttribute(GetType(System.ComponentModel.CategoryAttribute), True)
                 If Not catAttrib Is Nothing Then
                     category = catAttrib.Category

@@ -77,7 +77,7 @@ Namespace Properties
 		''' Gets the nearest owner.
 		''' </summary>	
 		<System.Runtime.CompilerServices.Extension()>
-		Public Function NearestOwner(thisOwnedObject As IOwnedObject, ownerTypes As Type()) As Object
+		Public Function NearestOwner(thisOwnedObject As IOwnedObject, ParamArray ownerTypes As Type()) As Object
 			' Within one level any listed type matches. A nearer level wins over the order of
 			' ownerTypes.
 			For Each ownerType In ownerTypes

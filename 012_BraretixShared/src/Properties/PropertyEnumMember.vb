@@ -49,6 +49,25 @@ Namespace Properties
         End Sub
 
         ''' <summary>
+        ''' The image shown beside the member's name, or Nothing.
+        ''' </summary>
+        Private m_Image As System.Drawing.Image
+
+        Public ReadOnly Property Image() As System.Drawing.Image
+            Get
+                Return m_Image
+            End Get
+        End Property
+
+        ''' <summary>
+        ''' Initializes a new instance of the class from a name, numerical value and image.
+        ''' </summary>
+        Public Sub New(ByVal numericValue As Double, ByVal name As String, ByVal image As System.Drawing.Image)
+            Me.New(numericValue, name)
+            m_Image = image
+        End Sub
+
+        ''' <summary>
         ''' Initializes a new instance of the class from a <see cref="System.Enum">Enum</see> value.
         ''' </summary>
         ''' <param name="enumValue">

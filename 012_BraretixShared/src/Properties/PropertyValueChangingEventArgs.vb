@@ -49,6 +49,16 @@ Public Class PropertyValueChangingEventArgs
         End Get
     End Property
 
+    ''' <summary>
+    ''' True when the new value differs from the current one (Object.Equals), as ValueChanged of
+    ''' the changed event.
+    ''' </summary>
+    Public Overridable ReadOnly Property ValueChanging As Boolean
+        Get
+            Return Not Object.Equals(m_CurrentValue, m_NewValue)
+        End Get
+    End Property
+
     Public Sub New(ByVal prop As ObjectProperty, ByVal currentValue As Object, ByVal newValue As Object)
         m_Property = prop
         m_CurrentValue = currentValue

@@ -9,6 +9,24 @@ Public Class TreeNodeComponentCollection(Of T As {Collections.ITreeNode(Of T), I
 
     Private m_Owner As Collections.ITreeNodeContainer(Of T)
 
+    Private Property ITreeNodeCollection_EnsureNamesUnique As Boolean Implements Collections.ITreeNodeCollection(Of T).EnsureNamesUnique
+        Get
+            Return Me.EnsureNamesUnique
+        End Get
+        Set(value As Boolean)
+            Me.EnsureNamesUnique = value
+        End Set
+    End Property
+
+    Private Property ITreeNodeCollection_UniqueNameNumberSeparator As String Implements Collections.ITreeNodeCollection(Of T).UniqueNameNumberSeparator
+        Get
+            Return Me.UniqueNameNumberSeparator
+        End Get
+        Set(value As String)
+            Me.UniqueNameNumberSeparator = value
+        End Set
+    End Property
+
     Public Overloads ReadOnly Property Owner As Collections.ITreeNodeContainer(Of T) Implements Collections.ITreeNodeCollection(Of T).Owner
         Get
             Return m_Owner

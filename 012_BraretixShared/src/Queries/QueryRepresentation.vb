@@ -10,6 +10,7 @@ Namespace Queries
         ''' strong form, names in the weak (quoted) form, so a query reads back in the mode it was
         ''' written in.
         ''' </summary>
+        [Default] = Strong
         Identifier = Strong
         Path = Strong
         LocalQuery = Strong

@@ -181,7 +181,7 @@ Public Class CallMethodRule
 				Dim sameSignature As Boolean = True
 
 				' Get the informations
-				Dim methodParams() As ParameterInfo = method.GetParameters()
+				Dim methodParams() As Reflection.ParameterInfo = method.GetParameters()
 
 				' Compare the signatures (Available parameters and method signature)
 				If params Is Nothing Then

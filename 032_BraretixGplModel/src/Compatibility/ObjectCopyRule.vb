@@ -145,7 +145,7 @@ Public Class ObjectCopyRule
 					Dim props() As Reflection.PropertyInfo = targetObject.GetType().GetProperties()
 					' When several properties share the name, one typed Object is preferred.
 					' Otherwise the first one found is used.
-					For Each info In props
+					For Each info As Reflection.PropertyInfo In props
 						If String.Equals(info.Name, pathToTargetObject) Then
 							If targetPropertyInfo Is Nothing Then
 								targetPropertyInfo = info

@@ -248,7 +248,7 @@ Public Class DynamicArrayProperty(Of T As ResourceProperty)
     End Function
     Private Sub Insert(index As Integer, item As T) Implements IList(Of T).Insert
     End Sub
-    Private Property Item(index As Integer) As T Implements IList(Of T).Item
+    Public Property Item(index As Integer) As T Implements IList(Of T).Item
         Get
             Return CType(Elements(index), T)
         End Get

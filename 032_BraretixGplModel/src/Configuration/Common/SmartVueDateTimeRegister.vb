@@ -45,10 +45,10 @@ Namespace Configuration.Common
             If toResource.GetDateTimeFormat() = SmartVueDateTimeFormat.Time Then
                 p = toResource.GetTimeFormat()
             ElseIf toResource.GetDateTimeFormat() = SmartVueDateTimeFormat.Date Then
-                If (toResource.GetDateFormat() = SmartVueDateFormat.DDMMYYYY) Then
-                    p = SmartVueDateTimeFormat.DDMM
+                If (toResource.GetDateFormat() = SmartVueDateFormat.DayAndMonth) Then
+                    p = SmartVueDateTimeFormat.DayAndMonth
                 Else
-                    p = SmartVueDateTimeFormat.MMDD
+                    p = SmartVueDateTimeFormat.MonthAndDay
                 End If
             Else
                 p = toResource.GetDateTimeFormat()

@@ -71,6 +71,15 @@ Namespace Configuration.Common
             Me.m_SceneManager = manager
         End Sub
 
+        ''' <summary>
+        ''' The scene manager holding this enumeration, as set by SetSceneManager.
+        ''' </summary>
+        Protected ReadOnly Property SceneManager As SmartVueSceneManager
+            Get
+                Return Me.m_SceneManager
+            End Get
+        End Property
+
         Public Property Name As GenericProperty(Of String) Implements ISmartVueEntity.Name
             Get
                 Return Me.m_Name

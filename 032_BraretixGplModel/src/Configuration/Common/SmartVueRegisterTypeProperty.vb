@@ -30,7 +30,7 @@ Namespace Configuration.Common
         Public Sub New(owner As Object, name As String)
             MyBase.New(owner, name)
 
-            AddNewElement(New EnumerationProperty(Of SmartVueRegisterType)(Me, "Type", SmartVueRegisterType.Digital))
+            AddNewElement(New EnumerationProperty(Of SmartVueRegisterType)(Me, "Type", SmartVueRegisterType.Enumeration))
             AddNewElement(New ScalarProperty(Me, "Parameters", ScalarPropertyType.UnsignedInteger8Bits))
             AddNewElement(New ScalarProperty(Me, "DefaultValue", ScalarPropertyType.Real32Bits))
 
@@ -43,7 +43,7 @@ Namespace Configuration.Common
             ' Analog registers keep a 32-bit real default. Every other type stores it as an
             ' unsigned 32-bit integer.
             Select Case Type.Value
-                Case SmartVueRegisterType.Analog
+                Case SmartVueRegisterType.Value
 
                     DefaultValueProperty.Type = ScalarPropertyType.Real32Bits
 

@@ -1148,7 +1148,7 @@ Namespace Configuration.Common
           ' Static filter bits use the same two fields. The low byte goes to Down, and the high
           ' byte goes to Up with its top bit cleared, so only 15 bits fit. This matches the 15-bit
           ' selection field.
-          Dim bytes() As Byte = m_EnumerationFilterSelection.Value.GetBinaryData
+          Dim bytes() As Byte = m_EnumerationFilterSelection.Value.GetBinaryData(Endianness.Little)
           sceneProperty.UpButtonSceneIndex = bytes(1) And &H7F
           sceneProperty.DownButtonSceneIndex = bytes(0)
         Else

@@ -776,7 +776,7 @@ Public Class SmartVueSceneManager
             Case SmartVueSceneType.DisplaySpaceTemperature
                 NewScene.Name.Value = "Space Temp"
                 NewScene.SceneValue.Value = m_DefaultRegisters.Item(DefaultRegisterIndex.RoomSpaceTemperature)
-                NewScene.Temperature.Value = New SmartVueValueHolder(SmartVueUnit.Fahrenheit)
+                NewScene.Temperature.Value = New SmartVueValueHolder(SmartVueUnit.DegreesFahrenheit)
                 NewScene.Precision.Value = 1
             Case SmartVueSceneType.DisplayRelativeHumidity
                 NewScene.Name.Value = "Relative Humidity"
@@ -847,7 +847,7 @@ Public Class SmartVueSceneManager
                 NewScene.Text.Value = "CALIBRATION"
                 NewScene.SceneValue.Value = m_DefaultRegisters.Item(DefaultRegisterIndex.RoomSpaceTemperature)
                 NewScene.EditRealTime.Value = False
-                NewScene.Temperature.Value = New SmartVueValueHolder(SmartVueUnit.Fahrenheit)
+                NewScene.Temperature.Value = New SmartVueValueHolder(SmartVueUnit.DegreesFahrenheit)
                 NewScene.Precision.Value = 2
                 NewScene.AllowNullValue.Value = True
             Case SmartVueSceneType.CalibrateHumidity

@@ -5,6 +5,7 @@ Namespace Configuration.Variables
         ''' Returns the type from the enum member's TypeMapAttribute. Returns Nothing for values
         ''' without a named member or without the attribute.
         ''' </summary>
+        <System.Runtime.CompilerServices.Extension()>
         Public Function GetNativeMappedType(ByVal varType As SimpleVariableType) As Type
             Dim mi() As Reflection.MemberInfo = varType.GetType.GetMember(varType.ToString)
             If mi.Length = 0 Then Return Nothing

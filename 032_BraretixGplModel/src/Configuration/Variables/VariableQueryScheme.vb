@@ -102,7 +102,7 @@ Namespace Configuration.Variables
         End Function
 
         Private Function ResolveVariableFromFullName(container As ITreeNodeContainer(Of IVariableComponent), variableFullName As String) As IVariableComponent
-            For Each var As IVariableComponent In container.FlattenNodes(Of IVariableComponent)()
+            For Each var As IVariableComponent In container.FlattenNodes()
                 ' Names match case-insensitively, and the first match in flattened order wins.
                 If String.Equals(var.FullName.Value, variableFullName, StringComparison.InvariantCultureIgnoreCase) Then
                     Return var

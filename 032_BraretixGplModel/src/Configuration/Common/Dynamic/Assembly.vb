@@ -71,7 +71,7 @@ Namespace Configuration.Common.Dynamic
 			Dim output As New AssemblyCompilationOutput(mainOutput)
 
 			'notify the commands to compile
-			For Each command In Me.Commands
+			For Each command As DynamicConfigCommand In Me.Commands
 				' List order decides device command order; links do not depend on it, since the
 				' PreCompiled handshake works whichever of link and target runs first.
 				command.PreCompile(output)

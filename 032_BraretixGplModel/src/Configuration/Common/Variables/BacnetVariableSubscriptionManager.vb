@@ -56,7 +56,7 @@ Namespace Configuration.Common.Variables
     ''' <summary>
     ''' Registers variables that already exist; later ones arrive through VariableAdded.
     ''' </summary>
-    Public Sub Initialize()
+    Public Sub Initialize() Implements IPropertySubscriptionManager.Initialize
 
       'ajouter toutes les variable busnet déja présent
       For Each liveVar As LiveBacnetVariable In m_VariableManager.GetVariables(Of LiveBacnetVariable)
@@ -188,7 +188,7 @@ Namespace Configuration.Common.Variables
 
           If lastLoopWasFalse Then
             ' The first pass runs at once, then each pass waits 1 s.
-            Task.Delay(1000, m_PollerCancellationToken).Wait()
+            System.Threading.Tasks.Task.Delay(1000, m_PollerCancellationToken).Wait()
           End If
 
           m_BacnetService = Nothing

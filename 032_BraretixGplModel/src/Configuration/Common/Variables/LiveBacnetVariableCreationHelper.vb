@@ -70,7 +70,7 @@ Namespace Configuration.Common.Variables
     Public Shared Function GetVariableNameFromResource(resource As ResourceUsageInfo, propId As PropertyIdentifier) As String
       ' The enum member name is appended, so a resource "AHU1" with PROP_PRESENT_VALUE gives
       ' "AHU1_PROP_PRESENT_VALUE" before the validity check.
-      Return Variable.EnsureVariableNameValidity(resource.Name & "_" & PropertyIdentifier.GetName(propId.GetType, propId))
+      Return Global.Braretix.Gpl.Model.Configuration.Variables.Variable.EnsureVariableNameValidity(resource.Name & "_" & PropertyIdentifier.GetName(propId.GetType, propId))
     End Function
 
   End Class

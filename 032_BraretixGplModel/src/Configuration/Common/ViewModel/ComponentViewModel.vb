@@ -338,10 +338,10 @@ Namespace Configuration.Common.ViewModel
         End Sub
 
         Public Overrides Function Clone() As Braretix.Shared.Properties.Component
-            Dim result As Component
+            Dim result As Braretix.Shared.Properties.Component
             ' The derived type needs a public constructor taking just the model object.
             ' ExtraObject is not passed to the clone.
-            result = CType(System.Activator.CreateInstance(Me.GetType(), ModelObject), Component)
+            result = CType(System.Activator.CreateInstance(Me.GetType(), ModelObject), Braretix.Shared.Properties.Component)
             CopyTo(result)
             Return result
         End Function
