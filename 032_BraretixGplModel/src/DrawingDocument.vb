@@ -662,7 +662,7 @@ Public Class DrawingDocument
         ' Any unit other than Imperial is treated as millimetres. The same holds for all the
         ' helpers below.
         Select Case unit
-            Case MeasurementSystem.Imperial
+            Case MeasurementSystem.US
                 Return GetInchOnPixel(value)
 
             Case Else
@@ -696,7 +696,7 @@ Public Class DrawingDocument
 
     Public Shared Function GetUnitNameOnMeasurementSystem(ByVal unit As MeasurementSystem) As String
         Select Case unit
-            Case MeasurementSystem.Imperial
+            Case MeasurementSystem.US
                 Return My.Resources.Model_Strings.DrawingDocument_Unit_Inches
             Case Else
                 Return My.Resources.Model_Strings.DrawingDocument_Unit_Millimeters
@@ -708,7 +708,7 @@ Public Class DrawingDocument
         ' on the other throws InvalidCastException.
         If Not IsNumeric(width) AndAlso Not IsNumeric(height) Then
             Return Size.Empty
-        ElseIf unit = MeasurementSystem.Imperial Then
+        ElseIf unit = MeasurementSystem.US Then
             Return GetPixelSizeOnInch(width, height)
         Else
             Return GetPixelSizeOnMillimeter(width, height)
@@ -716,7 +716,7 @@ Public Class DrawingDocument
     End Function
 
     Private Shared Function GetPixelSizeOnMeasurementSystem(ByVal value As SizeF, ByVal unit As MeasurementSystem) As Size
-        If unit = MeasurementSystem.Imperial Then
+        If unit = MeasurementSystem.US Then
             Return GetPixelSizeOnInch(value)
         Else
             Return GetPixelSizeOnMillimeter(value)
@@ -724,7 +724,7 @@ Public Class DrawingDocument
     End Function
 
     Private Shared Function GetSizeOnMeasurementSystemFromPixel(ByVal value As Size, ByVal unit As MeasurementSystem) As SizeF
-        If unit = MeasurementSystem.Imperial Then
+        If unit = MeasurementSystem.US Then
             Return GetInchSizeOnPixel(value)
         Else
             Return GetMillimeterSizeOnPixel(value)
@@ -732,7 +732,7 @@ Public Class DrawingDocument
     End Function
 
     Public Shared Function GetPixelValueOnMeasurementSystem(ByVal value As Single, ByVal unit As MeasurementSystem) As Single
-        If unit = MeasurementSystem.Imperial Then
+        If unit = MeasurementSystem.US Then
             Return GetPixelOnInch(value)
         Else
             Return GetPixelOnMillimeter(value)
@@ -740,7 +740,7 @@ Public Class DrawingDocument
     End Function
 
     Public Shared Function GetValueOnMeasurementSystemFromPixel(ByVal value As Single, ByVal unit As MeasurementSystem) As Single
-        If unit = MeasurementSystem.Imperial Then
+        If unit = MeasurementSystem.US Then
             Return GetInchOnPixel(value)
         Else
             Return GetMillimeterOnPixel(value)

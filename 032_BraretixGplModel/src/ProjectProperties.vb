@@ -319,7 +319,7 @@ Public Class ProjectProperties
       ' CreationDate has no setter here. Outside this class it changes only through FromXml or
       ' deserialization.
       Me.m_CreationDate = Date.Now
-      Me.m_MeasurementSystem = MeasurementSystem.None
+      Me.m_MeasurementSystem = MeasurementSystem.Metric
 
       ' The version comes from the entry assembly, or from this library when there is none (see
       ' GetEntryAssembly).
@@ -474,7 +474,7 @@ Public Class ProjectProperties
             GetType(MeasurementSystem), _
             XmlTools.GetElementValue( _
                "MeasurementSystem", projectInfo, _
-               MeasurementSystem.None.ToString())))
+               MeasurementSystem.Metric.ToString())))
 
          ' A missing element falls back to the running application's version string.
          System.Version.TryParse( _

@@ -339,7 +339,7 @@ Namespace Configuration.Common
 			Me.m_Name = XmlTools.GetAttributeValue("name", node, String.Empty)
 			Me.m_NameSize = Int32.Parse(XmlTools.GetAttributeValue("nameSize", node, -1))
 			Me.m_BoundProperty = XmlTools.GetAttributeValue("bindTo", node, String.Empty)
-			Me.m_UnitId = Int32.Parse(XmlTools.GetAttributeValue("unitId", node, EngineeringUnits.NoUnit))
+			Me.m_UnitId = Int32.Parse(XmlTools.GetAttributeValue("unitId", node, EngineeringUnits.NoUnits))
 			' Absent bounds default to the full Double range.
 			Me.m_MinimumValue = Double.Parse(XmlTools.GetAttributeValue("minValue", node, Double.MinValue.ToString("r")) )
 			Me.m_MaximumValue = Double.Parse(XmlTools.GetAttributeValue("maxValue", node, Double.MaxValue.ToString("r")) )

@@ -110,8 +110,8 @@ Namespace Configuration.Common
                         ' Units come from the networks and ARE Celsius. The metric system is set for the project.
                         ' We'll display everything with Celsius. The source and destination SI will be Celsius.
                         ' The destination US will be null. This will deactivate the "other" units in the TEX.
-                        sourceUnits = UnitsManager.GetUnit(EngineeringUnits.Celsius)
-                        destinationSI = UnitsManager.GetUnit(EngineeringUnits.Celsius)
+                        sourceUnits = UnitsManager.GetUnit(EngineeringUnits.DegreesCelsius)
+                        destinationSI = UnitsManager.GetUnit(EngineeringUnits.DegreesCelsius)
                         destinationUS = Nothing
                     Else
                         ' Units come from the networks and ARE Celsius. The imperial system is set for the project.

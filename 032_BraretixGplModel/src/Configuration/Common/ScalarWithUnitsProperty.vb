@@ -175,7 +175,7 @@ Namespace Configuration.Common
         ''' </summary>
         ''' <param name="unit">The unit to interpret the value with.</param>
         ''' <returns>The value of the property.</returns>
-        Public Function GetValueForUnit(ByVal unit As Unit) As Object
+        Public Function GetValueForUnit(ByVal unit As Unit) As Object Implements IPropertyWithUnits.GetValueForUnit
             Dim temp As Double = CType(MyBase.GetValue(), Double)
             If Not unit Is Nothing AndAlso Not m_BaseUnits Is Nothing Then
                 temp = m_BaseUnits.ConvertValue(temp, unit)
@@ -196,7 +196,7 @@ Namespace Configuration.Common
         ''' </summary>
         ''' <param name="value">The value to set the property with.</param>
         ''' <param name="unit">The unit to interpret the value with.</param>
-        Public Sub SetValueFromUnit(ByVal value As Object, ByVal unit As Unit)
+        Public Sub SetValueFromUnit(ByVal value As Object, ByVal unit As Unit) Implements IPropertyWithUnits.SetValueFromUnit
             If Not unit Is Nothing AndAlso Not m_BaseUnits Is Nothing Then
                 ' Invariant culture makes a string such as "1.5" convert the same way on any
                 ' regional setting. The conversion only happens when both units are known.
@@ -220,7 +220,7 @@ Namespace Configuration.Common
         ''' <summary>
         ''' Stores the value exactly as given, already in base units, with no conversion.
         ''' </summary>
-        Public Sub FastSetBaseValue(ByVal value As Object)
+        Public Sub FastSetBaseValue(ByVal value As Object) Implements IPropertyWithUnits.FastSetBaseValue
             MyBase.FastSetValue(value)
         End Sub
 
@@ -228,7 +228,7 @@ Namespace Configuration.Common
             ' Si on peut changer d'units...
             If Not m_FreezeUnits AndAlso Not Units Is Nothing Then
                 Dim group As UnitGroup = Units.Group
-                If newSystem = MeasurementSystem.SI AndAlso Not group.BaseSiUnit Is Nothing Then
+                If newSystem = MeasurementSystem.Metric AndAlso Not group.BaseSiUnit Is Nothing Then
                     ' Si le system de mesures actuel est celui en US...
                     If Units.MeasurementSystem <> newSystem Then
                         Units = group.BaseSiUnit
@@ -246,7 +246,7 @@ Namespace Configuration.Common
         ''' Set the Units of the property.
         ''' </summary>
         ''' <param name="units">The units to set</param>
-        Public Sub SetBaseUnits(ByVal units As Unit)
+        Public Sub SetBaseUnits(ByVal units As Unit) Implements IPropertyWithUnits.SetBaseUnits
             ' Only replaces the base unit. The stored number is not converted.
             m_BaseUnits = units
         End Sub

@@ -64,7 +64,7 @@ Namespace Configuration.Common
             ' Only the first default register is affected. The unit becomes degrees Celsius for SI
             ' and Fahrenheit for any other system, and is saved immediately.
             If Me.IsDefaultRegister AndAlso Me.SceneManager.DefaultRegisters.IndexOf(Me) = 0 Then
-                If newSystem = Braretix.Network.Data.MeasurementSystem.SI Then
+                If newSystem = Braretix.Network.Data.MeasurementSystem.Metric Then
                     Me.Unit.Value = SmartVueUnit.DegreesCelsius
                 Else
                     Me.Unit.Value = SmartVueUnit.DegreesFahrenheit

@@ -111,7 +111,7 @@ Namespace Configuration.Variables
             ' Units are enabled under the same condition as the range conversion above.
             If TryCast(prop, IPropertyWithUnits) IsNot Nothing AndAlso DirectCast(prop, IPropertyWithUnits).BaseUnits IsNot Nothing Then
                 newVariable.UseUnits.Value = True
-                newVariable.SiUnit.Value = GetVariableUnitIdFromProperty(prop, MeasurementSystem.SI)
+                newVariable.SiUnit.Value = GetVariableUnitIdFromProperty(prop, MeasurementSystem.Metric)
                 newVariable.UsUnit.Value = GetVariableUnitIdFromProperty(prop, MeasurementSystem.US)
             End If
 
@@ -246,7 +246,7 @@ Namespace Configuration.Variables
 
                 If propertyWithUnit.Units.Group.BaseUsUnit IsNot Nothing AndAlso measurementSystem = MeasurementSystem.US Then
                     defaultUnit = propertyWithUnit.Units.Group.BaseUsUnit.Id
-                ElseIf propertyWithUnit.Units.Group.BaseSiUnit IsNot Nothing AndAlso measurementSystem = MeasurementSystem.SI Then
+                ElseIf propertyWithUnit.Units.Group.BaseSiUnit IsNot Nothing AndAlso measurementSystem = MeasurementSystem.Metric Then
                     defaultUnit = propertyWithUnit.Units.Group.BaseSiUnit.Id
                 End If
             End If

@@ -144,7 +144,7 @@ Namespace Configuration.Common.Variables
             AddProperty(New GenericProperty(Of Integer)(Me, "WritePriority"))
 
             ' Set the default value of the read property
-            Target.Value.ObjectType.Value = ObjectType.DeviceObject
+            Target.Value.ObjectType.Value = ObjectType.Device
             Target.Value.ObjectInstance.Value = 0
             Target.Value.PropertyIdentifier.Value = PropertyIdentifier.ObjectName
             Target.Value.UseLocalDevice.Value = True
@@ -359,13 +359,13 @@ Namespace Configuration.Common.Variables
                             wrappedValue = Convert.ToBoolean(wrappedValue)
 
                         Case SimpleVariableType.Enum
-                            If Target.Value.ObjectType.Value = ObjectType.BinaryInputObject OrElse
-                           Target.Value.ObjectType.Value = ObjectType.BinaryOutputObject OrElse
-                           Target.Value.ObjectType.Value = ObjectType.BinaryValueObject Then
+                            If Target.Value.ObjectType.Value = ObjectType.BinaryInput OrElse
+                           Target.Value.ObjectType.Value = ObjectType.BinaryOutput OrElse
+                           Target.Value.ObjectType.Value = ObjectType.BinaryValue Then
                                 ' Binary objects take BinaryPV. Zero maps to BinaryInactive and
                                 ' any other number maps to BinaryActive, so 2 is written as
                                 ' active.
-                                wrappedValue = If(wrappedValue = 0, BinaryPV.BinaryInactive, BinaryPV.BinaryActive)
+                                wrappedValue = If(wrappedValue = 0, BinaryPV.Inactive, BinaryPV.Active)
                             Else
                                 wrappedValue = Convert.ToUInt32(wrappedValue)
                             End If
@@ -423,12 +423,12 @@ Namespace Configuration.Common.Variables
 
             ' A device object always offers the single instance 0, labelled "Current Device",
             ' matching the default Target.
-            If Target.Value.ObjectType.Value = ObjectType.DeviceObject Then
+            If Target.Value.ObjectType.Value = ObjectType.Device Then
                 members.Add(New PropertyEnumMember(0, "Current Device"))
             Else
                 For Each obj As IBacnetObjectResource In Project.ResourceManager.GetResources(Of IBacnetObjectResource)(True)
                     If obj.ObjectType = Target.Value.ObjectType.Value Then
-                        members.Add(New PropertyEnumMember(obj.GetObjectIdentifier().InstanceId, obj.Name))
+                        members.Add(New PropertyEnumMember(obj.GetObjectIdentifier().InstanceId, DirectCast(obj, ResourceUsageInfo).Name))
                     End If
                 Next
             End If
@@ -482,9 +482,9 @@ Namespace Configuration.Common.Variables
                     ' Multistate present values are unsigned numbers in BACnet, but they are shown
                     ' as Enum so the states can be chosen by name.
                     If propertyId = PropertyIdentifier.PresentValue AndAlso
-                       (Target.Value.ObjectType.Value = ObjectType.MultistateValueObject OrElse
-                        Target.Value.ObjectType.Value = ObjectType.MultistateInputObject OrElse
-                        Target.Value.ObjectType.Value = ObjectType.MultistateOutputObject) Then
+                       (Target.Value.ObjectType.Value = ObjectType.MultiStateValue OrElse
+                        Target.Value.ObjectType.Value = ObjectType.MultiStateInput OrElse
+                        Target.Value.ObjectType.Value = ObjectType.MultiStateOutput) Then
                         Return SimpleVariableType.Enum
                     End If
 
