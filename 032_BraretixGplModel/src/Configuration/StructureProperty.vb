@@ -187,6 +187,13 @@ Namespace Configuration
             Return Nothing
         End Function
 
+        ''' <summary>
+        ''' The element of the given name as the element type its caller knows, or Nothing.
+        ''' </summary>
+        Protected Function GetElement(Of T As ResourceProperty)(ByVal elementName As String) As T
+            Return DirectCast(GetElement(elementName), T)
+        End Function
+
         #End Region
 
     End Class
