@@ -341,6 +341,22 @@ Namespace Properties
             Me.Members.Remove(prop)
         End Sub
 
+        ''' <summary>
+        ''' Moves a property of this component to a position in the member order; a position past
+        ''' the end puts it last.
+        ''' </summary>
+        Protected Sub MovePropertyToIndex(ByVal prop As ObjectProperty, ByVal index As Integer)
+            If Not Me.Members.Remove(prop) Then Return
+            Me.Members.Insert(Math.Min(index, Me.Members.Count), prop)
+        End Sub
+
+        ''' <summary>
+        ''' The position after the last member, where a moved property goes last.
+        ''' </summary>
+        Protected Function GetNextAvailablePropertyIndex() As Integer
+            Return Me.Members.Count
+        End Function
+
         Private Overloads Function GetAttributes() As System.ComponentModel.AttributeCollection Implements System.ComponentModel.ICustomTypeDescriptor.GetAttributes
             Return TypeDescriptor.GetAttributes(Me, True)
         End Function

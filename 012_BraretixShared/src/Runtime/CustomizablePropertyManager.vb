@@ -217,22 +217,6 @@ Namespace Runtime
       End If
     End Sub
 
-    ''' <summary>
-    ''' Calls the function customized under a name for a type or, failing that, its nearest base
-    ''' type, with the given arguments, and puts its return value in result.
-    ''' </summary>
-    ''' <returns>False, leaving result unchanged, when no type up to Object has it customized.</returns>
-    Public Shared Function TryInvokeFunction(Of T)(ByVal type As Type, ByVal name As String, ByRef result As T, ByVal ParamArray params As Object()) As Boolean
-      If Exists(type, name) Then
-        Dim method As [Delegate] = DirectCast(GetPropertyValue(type, name), [Delegate])
-        result = CType(method.DynamicInvoke(params), T)
-        Return True
-      ElseIf Not type.BaseType Is Nothing Then
-        Return TryInvokeFunction(type.BaseType, name, result, params)
-      End If
-      Return False
-    End Function
-
 #End Region
 
   End Class
