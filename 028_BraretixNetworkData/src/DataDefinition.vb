@@ -915,6 +915,19 @@ Partial Public MustInherit Class Device
         Return DatabaseFiles.Contains(filename)
     End Function
 
+    Private Sub Service_DeleteFile(obj As INetworkObject, filename As String) Implements IDatabaseFileService.DeleteFile
+        Dim file As DatabaseFile = DatabaseFiles.FirstOrDefault(Function(item) item.ProgrammaticName = filename)
+        If file IsNot Nothing Then file.Delete()
+    End Sub
+
+    Private Function Service_ListFiles(obj As INetworkObject) As IEnumerable(Of String) Implements IDatabaseFileService.ListFiles
+        Return DatabaseFiles.Select(Function(item) item.ProgrammaticName).ToList()
+    End Function
+
+    Private Function Service_GetInvalidFilenameChars() As Char() Implements IDatabaseFileService.GetInvalidFilenameChars
+        Return DataObjectServer.GetInvalidNameChars()
+    End Function
+
     Public Overridable Function GetDateTime() As DateTime
         ' DateTime.MinValue is the default result when a device does not override this.
         Return DateTime.MinValue

@@ -12,5 +12,11 @@ Namespace Services
         Function ReadFile(ByVal obj As INetworkObject, ByVal filename As String) As Byte()
 
         Function FileExists(ByVal obj As INetworkObject, ByVal filename As String) As Boolean
+
+        Sub DeleteFile(ByVal obj As INetworkObject, ByVal filename As String)
+
+        Function ListFiles(ByVal obj As INetworkObject) As IEnumerable(Of String)
+
+        Function GetInvalidFilenameChars() As Char()
     End Interface
 End Namespace
