@@ -34,6 +34,10 @@ Public MustInherit Class PortFormat
     Return GetFormattedText(value, project, precision, False)
   End Function
 
+  Public Shared Function GetFormattedSingle(ByVal dblValue As Single) As String
+    Return GetFormattedSingle(dblValue, 4)
+  End Function
+
   Public Shared Function GetFormattedSingle(ByVal dblValue As Single, ByVal precision As Integer) As String
     Return GetFormattedSingle(dblValue, precision, False)
   End Function

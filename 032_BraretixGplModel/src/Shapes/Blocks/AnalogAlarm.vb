@@ -111,8 +111,8 @@ Namespace Shapes.Blocks
         ''' </summary>
         Public Sub New()
             CreateBlocks()
-            Me.OutputPorts(0).Format = New Network.Data.BooleanFormat
-            Me.OutputPorts(1).Format = New Network.Data.BooleanFormat
+            Me.OutputPorts(0).Format = New BooleanFormat
+            Me.OutputPorts(1).Format = New BooleanFormat
         End Sub
 
         ''' <summary>
@@ -171,14 +171,14 @@ Namespace Shapes.Blocks
             ActivationDelayProperty.AddLinkedProperty(InternalConstantNumeric8.ValueProperty)
 
             ' Exported input
-            CreateExportedInput("Input", Network.Data.PortType.Numeric, New System.Drawing.Point(24, 96))
-            CreateExportedInput("LowLimit", Network.Data.PortType.Numeric, New System.Drawing.Point(24, 192))
-            CreateExportedInput("HiLimit", Network.Data.PortType.Numeric, New System.Drawing.Point(24, 540))
-            CreateExportedInput("Enabled", Network.Data.PortType.Numeric, New System.Drawing.Point(1008, 360))
+            CreateExportedInput("Input", PortType.Numeric, New System.Drawing.Point(24, 96))
+            CreateExportedInput("LowLimit", PortType.Numeric, New System.Drawing.Point(24, 192))
+            CreateExportedInput("HiLimit", PortType.Numeric, New System.Drawing.Point(24, 540))
+            CreateExportedInput("Enabled", PortType.Numeric, New System.Drawing.Point(1008, 360))
 
             ' Exported output
-            CreateExportedOutput("LowFault", Network.Data.PortType.Numeric, New System.Drawing.Point(1356, 180))
-            CreateExportedOutput("HiFault", Network.Data.PortType.Numeric, New System.Drawing.Point(1368, 540))
+            CreateExportedOutput("LowFault", PortType.Numeric, New System.Drawing.Point(1356, 180))
+            CreateExportedOutput("HiFault", PortType.Numeric, New System.Drawing.Point(1368, 540))
 
             ' Links
             Block.CreateLink(Hysteresis_Low1.OutputPorts("Output"), Not1.InputPorts("Input"))

@@ -299,6 +299,13 @@ Namespace Shapes.Blocks
         End Function
 
         ''' <summary>
+        ''' Creates a link between two ports taken from port collections (Option Strict On callers).
+        ''' </summary>
+        Public Shared Function CreateLink(ByVal fromPort As IPort, ByVal toPort As IPort) As Boolean
+            Return CreateLink(DirectCast(fromPort, IOutputPort), DirectCast(toPort, IInputPort), LinkCreationOptions.Default)
+        End Function
+
+        ''' <summary>
         ''' Creates a link between two blocks.
         ''' </summary>
         ''' <param name="fromPort">The output port from which the link is created.</param>

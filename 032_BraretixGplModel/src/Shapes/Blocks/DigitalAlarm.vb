@@ -89,8 +89,8 @@ Namespace Shapes.Blocks
         ''' </summary>
         Public Sub New()
             CreateBlocks()
-            Me.OutputPorts(0).Format = New Network.Data.BooleanFormat
-            Me.OutputPorts(1).Format = New Network.Data.BooleanFormat
+            Me.OutputPorts(0).Format = New BooleanFormat
+            Me.OutputPorts(1).Format = New BooleanFormat
         End Sub
 
         ''' <summary>
@@ -137,13 +137,13 @@ Namespace Shapes.Blocks
             Dim Not_Input As New [Not]
 
             ' Exported input
-            CreateExportedInput("Input", Network.Data.PortType.Numeric, New System.Drawing.Point(24, 276))
-            CreateExportedInput("Status", Network.Data.PortType.Numeric, New System.Drawing.Point(24, 372))
-            CreateExportedInput("Enabled", Network.Data.PortType.Numeric, New System.Drawing.Point(660, 420))
+            CreateExportedInput("Input", PortType.Numeric, New System.Drawing.Point(24, 276))
+            CreateExportedInput("Status", PortType.Numeric, New System.Drawing.Point(24, 372))
+            CreateExportedInput("Enabled", PortType.Numeric, New System.Drawing.Point(660, 420))
 
             ' Exported output
-            CreateExportedOutput("RunFault", Network.Data.PortType.Numeric, New System.Drawing.Point(912, 240))
-            CreateExportedOutput("StopFault", Network.Data.PortType.Numeric, New System.Drawing.Point(912, 600))
+            CreateExportedOutput("RunFault", PortType.Numeric, New System.Drawing.Point(912, 240))
+            CreateExportedOutput("StopFault", PortType.Numeric, New System.Drawing.Point(912, 600))
 
             ' Links
             Block.CreateLink(Switch_Run1.OutputPorts("Output"), OutputPorts("RunFault"))

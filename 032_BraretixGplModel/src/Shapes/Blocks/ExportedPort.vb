@@ -345,7 +345,7 @@ Namespace Shapes.Blocks
         Private Function ICustomTypeDescriptor_GetProperties() As PropertyDescriptorCollection Implements ICustomTypeDescriptor.GetProperties
             ' Properties come from the shared helper. The other members pass noCustomTypeDesc =
             ' True to TypeDescriptor so the calls do not loop back into this descriptor.
-            Return Braretix.Shared.ComponentModel.ObjectTypeDescriptorHelper.GetProperties(Me)
+            Return Braretix.Shared.ComponentModel.ObjectTypeDescriptorHelper.GetProperties(Me, New Attribute() {})
         End Function
 
         Private Function ICustomTypeDescriptor_GetProperties(ByVal attributes() As Attribute) As PropertyDescriptorCollection Implements ICustomTypeDescriptor.GetProperties

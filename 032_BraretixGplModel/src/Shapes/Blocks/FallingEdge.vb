@@ -57,10 +57,10 @@ Public Class FallingEdge
     outerCompositeBlock.CreateExportedOutput("Next", PortType.Numeric, New Point(140, 350))
 
     'Set the Outer CompositeBlock
-    Dim graphicalBlockIn As Block = CreateLink(InputPorts("Input"), outerCompositeBlock.InputPorts("Input"))
-    Dim graphicalBlockOut As Block = CreateLink(outerCompositeBlock.OutputPorts("Output"), OutputPorts("Output"))
+    Dim graphicalBlockIn As Boolean = CreateLink(InputPorts("Input"), outerCompositeBlock.InputPorts("Input"))
+    Dim graphicalBlockOut As Boolean = CreateLink(outerCompositeBlock.OutputPorts("Output"), OutputPorts("Output"))
     ' Feedback link inside the outer block: Next is routed back into In-1.
-    Dim graphicalBlockOutIn As Block = CreateLink(outerCompositeBlock.OutputPorts("Next"), outerCompositeBlock.InputPorts("In-1"))
+    Dim graphicalBlockOutIn As Boolean = CreateLink(outerCompositeBlock.OutputPorts("Next"), outerCompositeBlock.InputPorts("In-1"))
 
     outerCompositeBlock.Bounds = New Rectangle(200, 170, 100, 67)
     Me.Shapes.Add(outerCompositeBlock)
@@ -71,12 +71,12 @@ Public Class FallingEdge
     Dim notBlock As New [Not]
 
     ' Input passes straight through to Next, which supplies the fed-back value.
-    Dim graphicalBlock As Block = CreateLink(outerCompositeBlock.InputPorts("Input"), outerCompositeBlock.OutputPorts("Next"))
-    Dim graphicalBlockOutput As Block = CreateLink(outerCompositeBlock.InputPorts("Input"), notBlock.InputPorts("Input"))
-    Dim graphicalBlockIn1 As Block = CreateLink(outerCompositeBlock.InputPorts("In-1"), andDeriv.InputPorts("Input2"))
+    Dim graphicalBlock As Boolean = CreateLink(outerCompositeBlock.InputPorts("Input"), outerCompositeBlock.OutputPorts("Next"))
+    Dim graphicalBlockOutput As Boolean = CreateLink(outerCompositeBlock.InputPorts("Input"), notBlock.InputPorts("Input"))
+    Dim graphicalBlockIn1 As Boolean = CreateLink(outerCompositeBlock.InputPorts("In-1"), andDeriv.InputPorts("Input2"))
     ' The And result leaves the inner block through its Output.
-    Dim graphicalBlockFalse As Block = CreateLink(andDeriv.OutputPorts("Output"), outerCompositeBlock.OutputPorts("Output"))
-    Dim graphicalBlockNot As Block = CreateLink(notBlock.OutputPorts("Output"), andDeriv.InputPorts("Input1"))
+    Dim graphicalBlockFalse As Boolean = CreateLink(andDeriv.OutputPorts("Output"), outerCompositeBlock.OutputPorts("Output"))
+    Dim graphicalBlockNot As Boolean = CreateLink(notBlock.OutputPorts("Output"), andDeriv.InputPorts("Input1"))
 
     andDeriv.Bounds = New Rectangle(460, 140, 100, 67)
     notBlock.Bounds = New Rectangle(210, 120, 100, 50)

@@ -359,7 +359,7 @@ Namespace Shapes.Blocks
             ' run on a thread-pool thread, so handlers that touch Windows Forms controls must
             ' marshal to the UI thread.
             If Project.DevicePlatform.Debugger.Active Then
-                Task.Delay(LogInterval).ContinueWith(Sub() RefreshDebugValues())
+                System.Threading.Tasks.Task.Delay(LogInterval).ContinueWith(Sub() RefreshDebugValues())
             End If
         End Sub
 
@@ -372,7 +372,7 @@ Namespace Shapes.Blocks
         Private Sub IDebuggerEventsListener_NotifyDebugStarted(platform As Platforms.Platform) Implements IDebuggerEventsListener.NotifyDebugStarted
             ' The first poll comes one LogInterval after debug starts. NotifyDebugStopped does
             ' nothing, because polling ends by itself once Active is false.
-            Task.Delay(LogInterval).ContinueWith(Sub() RefreshDebugValues())
+            System.Threading.Tasks.Task.Delay(LogInterval).ContinueWith(Sub() RefreshDebugValues())
         End Sub
 
         ''' <summary>

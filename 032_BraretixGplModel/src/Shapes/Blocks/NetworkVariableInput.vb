@@ -210,7 +210,7 @@ Namespace Shapes.Blocks
             ' Lets the Index be carried over when the block is copied as a custom block.
             Me.IndexProperty().AllowCustomBlockCopy = True
 
-            Properties.Add(New IntegerProperty("MeasurementSystem", 0, Braretix.Gpl.Model.Platforms.UnitConversionInfo.UnitType.None))
+            Properties.Add(New IntegerProperty("MeasurementSystem", 0, Network.Data.MeasurementSystem.Metric))
 
         End Sub
 

@@ -167,7 +167,7 @@ Namespace Shapes.Blocks
                 If Not String.IsNullOrEmpty(CType(newValue, String)) AndAlso Not String.IsNullOrEmpty(CType(oldValue, String)) Then
                     Dim affectedReferenceTags As List(Of IncomingTag) = GetIncomingTags(CType(oldValue, String))
 
-                    For Each tag In affectedReferenceTags
+                    For Each tag As IncomingTag In affectedReferenceTags
                         tag.TagName = CType(newValue, String)
                     Next
                 End If

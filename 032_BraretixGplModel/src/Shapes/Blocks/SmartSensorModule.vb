@@ -170,9 +170,9 @@ Namespace Shapes.Blocks
                 Dim exportedOutputPort = Me.CreateExportedOutput(output.OutputName, PortType.Numeric, New Point(700, y))
 
                 If output.OutputType = SmartSensorOutputType.HvacMode Then
-                    exportedOutputPort.Format = DrfEnumerationManager.Instance.GetEnumerationFormat(FileScope.Platform, ProgramIdInfo.Empty, "hvac_t")
+                    exportedOutputPort.Format = DrfEnumerationManager.Instance.GetEnumerationFormat(FileScope.Standard, ProgramIdInfo.Empty, "hvac_t")
                 ElseIf output.OutputType = SmartSensorOutputType.FanSpeed Then
-                    exportedOutputPort.Format = DrfEnumerationManager.Instance.GetEnumerationFormat(FileScope.Platform, ProgramIdInfo.Empty, "discrete_levels_t")
+                    exportedOutputPort.Format = DrfEnumerationManager.Instance.GetEnumerationFormat(FileScope.Standard, ProgramIdInfo.Empty, "discrete_levels_t")
                 End If
 
                 Dim inputBlock = New SmartSensorOutput()

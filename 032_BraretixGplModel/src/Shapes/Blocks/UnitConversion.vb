@@ -213,8 +213,8 @@ Namespace Shapes.Blocks
 
             ' Number is marked dependency-only with an offset of -1, and Input and every output
             ' list it as an input dependency.
-            NumberInput.Configuration.DependencyOnly = True
-            NumberInput.Configuration.DependencyOffsetValue = -1
+            CType(NumberInput.Configuration, InputPortConfiguration).DependencyOnly = True
+            CType(NumberInput.Configuration, InputPortConfiguration).DependencyOffsetValue = -1
             InputInput.Configuration.InputDependencies.Add(NumberInput)
             ' Only outputs that exist at this point receive the dependency on Number.
             For Each p As OutputPort In OutputPorts

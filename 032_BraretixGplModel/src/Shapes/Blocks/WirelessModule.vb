@@ -123,7 +123,7 @@ Namespace Shapes.Blocks
             Me.OutputPorts.Clear()
             Dim y = 100
 
-            For Each input In inputs
+            For Each input As WirelessInputInfo In inputs
                 Dim exportedInput = Me.CreateExportedOutput(input.InputName, PortType.Numeric, New Point(500, y))
                 Dim wirelessInput = New WirelessInput()
                 wirelessInput.Index = input.InputIndex

@@ -238,14 +238,14 @@ Namespace Shapes.Blocks.Bacnet
 
       ' CreatePorts must run first, because every accessor below looks up a port by name.
       CreatePorts()
-      OpenStateOutput.Format = New Braretix.Network.Data.Formats.BooleanFormat()
-      CloseStateOutput.Format = New Braretix.Network.Data.Formats.BooleanFormat()
+      OpenStateOutput.Format = New BooleanFormat()
+      CloseStateOutput.Format = New BooleanFormat()
       OpenOverrideSwitch.Format = GeneralEnumerationManager.Instance.GetEnumerationFormat("Bacnet.Controllers.OverrideSwitch")
-      OpenOverridePotentiometer.Format = New Braretix.Network.Data.Formats.EngineeringUnitsFormat(UnitsManager.GetUnit(EngineeringUnits.UNITS_PERCENTS))
-      OpenEffectiveOutput.Format = New Braretix.Network.Data.Formats.BooleanFormat()
+      OpenOverridePotentiometer.Format = New EngineeringUnitsFormat(UnitsManager.GetUnit(EngineeringUnits.UNITS_PERCENTS))
+      OpenEffectiveOutput.Format = New BooleanFormat()
       CloseOverrideSwitch.Format = GeneralEnumerationManager.Instance.GetEnumerationFormat("Bacnet.Controllers.OverrideSwitch")
-      CloseOverridePotentiometer.Format = New Braretix.Network.Data.Formats.EngineeringUnitsFormat(UnitsManager.GetUnit(EngineeringUnits.UNITS_PERCENTS))
-      CloseEffectiveOutput.Format = New Braretix.Network.Data.Formats.BooleanFormat()
+      CloseOverridePotentiometer.Format = New EngineeringUnitsFormat(UnitsManager.GetUnit(EngineeringUnits.UNITS_PERCENTS))
+      CloseEffectiveOutput.Format = New BooleanFormat()
       ' Both priority outputs use the standard BACnet priority enumeration.
       OpenPriorityOutput.Format = GeneralEnumerationManager.Instance.GetEnumerationFormat("Bacnet.Standard.Priority")
       ClosePriorityOutput.Format = GeneralEnumerationManager.Instance.GetEnumerationFormat("Bacnet.Standard.Priority")

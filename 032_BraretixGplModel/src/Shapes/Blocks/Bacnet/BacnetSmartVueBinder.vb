@@ -402,10 +402,10 @@ SinglePlatformRequirement("Debug")>
             m_ObjectReader.Bounds = New Rectangle(192, 192, 180, 48)
             m_ObjectReader.Name = "Read Object"
             m_ObjectIndexConstant.Bounds = New Rectangle(48, 216, 60, 12)
-            registerWriter.MemoryElement = BacnetMemoryElement.CommandRegister
+            registerWriter.MemoryElement = BacnetMemoryElement.SmartVueRegister
             registerWriter.Bounds = New Rectangle(672, 132, 204, 72)
             registerWriter.Name = "Write Register"
-            registerReader.MemoryElement = BacnetMemoryElement.CommandRegisterUpdate
+            registerReader.MemoryElement = BacnetMemoryElement.SmartVueRegisterUpdate
             registerReader.Bounds = New Rectangle(192, 312, 180, 48)
             registerReader.Name = "Read Register Update"
             m_RegisterIndexConstant.Bounds = New Rectangle(48, 156, 60, 12)
@@ -474,7 +474,7 @@ SinglePlatformRequirement("Debug")>
             objectIndexConstant.Bounds = New Rectangle(84, 132, 96, 12)
             objectIndexConstant.Description = "ObjectNumber"
             ' Reads the command register itself, not its update element, at the packed index.
-            objectReader.MemoryElement = BacnetMemoryElement.CommandRegister
+            objectReader.MemoryElement = BacnetMemoryElement.SmartVueRegister
             objectReader.Bounds = New Rectangle(216, 168, 180, 48)
             objectReader.Name = "Read Register"
             registerIndexConstant.Bounds = New Rectangle(84, 192, 96, 12)

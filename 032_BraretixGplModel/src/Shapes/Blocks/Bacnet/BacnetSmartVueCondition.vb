@@ -123,13 +123,13 @@ Namespace Shapes.Blocks.Bacnet
       ' turns off AutoAssign.
       IndexProperty.DisableResourceManagement = True
       ' The starting value is empty, which matches the DefaultValue("") attribute on Condition.
-      Properties.Add(New Braretix.Gpl.Model.Properties.StringProperty("Condition", String.Empty))
+      Properties.Add(New StringProperty("Condition", String.Empty))
     End Sub
 
     Private Sub CreatePorts()
-      InputPorts.Add(New Braretix.Gpl.Model.InputPort(Me, "Input", Braretix.Gpl.Model.PortType.Numeric, False, 1))
+      InputPorts.Add(New InputPort(Me, "Input", PortType.Numeric, False, 1))
 
-      OutputPorts.Add(New Braretix.Gpl.Model.OutputPort(Me, "Output", Braretix.Gpl.Model.PortType.Numeric, False))
+      OutputPorts.Add(New OutputPort(Me, "Output", PortType.Numeric, False))
 
     End Sub
 

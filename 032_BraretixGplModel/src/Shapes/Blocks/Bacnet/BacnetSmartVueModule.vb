@@ -466,52 +466,52 @@ Namespace Shapes.Blocks.Bacnet
         ''' <remarks></remarks>
         Private Sub CreatePorts()
             'Inputs
-            Me.InputPorts.Add(New InputPort(Me, "SpaceTempAlarmSetpoint", Configuration.Common.PortType.Numeric))
+            Me.InputPorts.Add(New InputPort(Me, "SpaceTempAlarmSetpoint", PortType.Numeric))
 
             'Outputs
-            Me.OutputPorts.Add(New OutputPort(Me, "SpaceTemp", Configuration.Common.PortType.Numeric, False))
+            Me.OutputPorts.Add(New OutputPort(Me, "SpaceTemp", PortType.Numeric, False))
             ' Port names are the keys used by the accessor properties above; renaming a port here
             ' without its accessor makes that accessor lookup fail.
-            Me.OutputPorts.Add(New OutputPort(Me, "SpaceTempOutOfService", Configuration.Common.PortType.Numeric))
-            Me.OutputPorts.Add(New OutputPort(Me, "SpaceTempFault", Configuration.Common.PortType.Numeric))
-            Me.OutputPorts.Add(New OutputPort(Me, "SpaceTempReliability", Configuration.Common.PortType.Numeric))
-            Me.OutputPorts.Add(New OutputPort(Me, "SpaceTempInAlarm", Configuration.Common.PortType.Numeric))
+            Me.OutputPorts.Add(New OutputPort(Me, "SpaceTempOutOfService", PortType.Numeric))
+            Me.OutputPorts.Add(New OutputPort(Me, "SpaceTempFault", PortType.Numeric))
+            Me.OutputPorts.Add(New OutputPort(Me, "SpaceTempReliability", PortType.Numeric))
+            Me.OutputPorts.Add(New OutputPort(Me, "SpaceTempInAlarm", PortType.Numeric))
 
             'Inputs
-            Me.InputPorts.Add(New InputPort(Me, "HumidityAlarmSetpoint", Configuration.Common.PortType.Numeric))
+            Me.InputPorts.Add(New InputPort(Me, "HumidityAlarmSetpoint", PortType.Numeric))
 
             'Outputs
-            Me.OutputPorts.Add(New OutputPort(Me, "Humidity", Configuration.Common.PortType.Numeric, False))
-            Me.OutputPorts.Add(New OutputPort(Me, "HumidityOutOfService", Configuration.Common.PortType.Numeric))
-            Me.OutputPorts.Add(New OutputPort(Me, "HumidityFault", Configuration.Common.PortType.Numeric))
-            Me.OutputPorts.Add(New OutputPort(Me, "HumidityReliability", Configuration.Common.PortType.Numeric))
-            Me.OutputPorts.Add(New OutputPort(Me, "HumidityInAlarm", Configuration.Common.PortType.Numeric))
+            Me.OutputPorts.Add(New OutputPort(Me, "Humidity", PortType.Numeric, False))
+            Me.OutputPorts.Add(New OutputPort(Me, "HumidityOutOfService", PortType.Numeric))
+            Me.OutputPorts.Add(New OutputPort(Me, "HumidityFault", PortType.Numeric))
+            Me.OutputPorts.Add(New OutputPort(Me, "HumidityReliability", PortType.Numeric))
+            Me.OutputPorts.Add(New OutputPort(Me, "HumidityInAlarm", PortType.Numeric))
 
             'Inputs
-            Me.InputPorts.Add(New InputPort(Me, "CO2AlarmSetpoint", Configuration.Common.PortType.Numeric))
+            Me.InputPorts.Add(New InputPort(Me, "CO2AlarmSetpoint", PortType.Numeric))
 
             'Outputs
-            Me.OutputPorts.Add(New OutputPort(Me, "CO2", Configuration.Common.PortType.Numeric, False))
-            Me.OutputPorts.Add(New OutputPort(Me, "CO2OutOfService", Configuration.Common.PortType.Numeric))
-            Me.OutputPorts.Add(New OutputPort(Me, "CO2Fault", Configuration.Common.PortType.Numeric))
-            Me.OutputPorts.Add(New OutputPort(Me, "CO2Reliability", Configuration.Common.PortType.Numeric))
-            Me.OutputPorts.Add(New OutputPort(Me, "CO2InAlarm", Configuration.Common.PortType.Numeric))
+            Me.OutputPorts.Add(New OutputPort(Me, "CO2", PortType.Numeric, False))
+            Me.OutputPorts.Add(New OutputPort(Me, "CO2OutOfService", PortType.Numeric))
+            Me.OutputPorts.Add(New OutputPort(Me, "CO2Fault", PortType.Numeric))
+            Me.OutputPorts.Add(New OutputPort(Me, "CO2Reliability", PortType.Numeric))
+            Me.OutputPorts.Add(New OutputPort(Me, "CO2InAlarm", PortType.Numeric))
 
             'Inputs
-            Me.InputPorts.Add(New InputPort(Me, "Elevation", Configuration.Common.PortType.Numeric))
+            Me.InputPorts.Add(New InputPort(Me, "Elevation", PortType.Numeric))
             ' The occupancy alarm input is registered as "MotionAlarmValue", which is the key
             ' OccupancyAlarmValue reads.
-            Me.InputPorts.Add(New InputPort(Me, "MotionAlarmValue", Configuration.Common.PortType.Numeric))
+            Me.InputPorts.Add(New InputPort(Me, "MotionAlarmValue", PortType.Numeric))
 
             'Outputs
-            Me.OutputPorts.Add(New OutputPort(Me, "Motion", Configuration.Common.PortType.Numeric, False))
-            Me.OutputPorts.Add(New OutputPort(Me, "MotionOutOfService", Configuration.Common.PortType.Numeric))
-            Me.OutputPorts.Add(New OutputPort(Me, "MotionFault", Configuration.Common.PortType.Numeric))
-            Me.OutputPorts.Add(New OutputPort(Me, "MotionReliability", Configuration.Common.PortType.Numeric))
-            Me.OutputPorts.Add(New OutputPort(Me, "MotionInAlarm", Configuration.Common.PortType.Numeric))
+            Me.OutputPorts.Add(New OutputPort(Me, "Motion", PortType.Numeric, False))
+            Me.OutputPorts.Add(New OutputPort(Me, "MotionOutOfService", PortType.Numeric))
+            Me.OutputPorts.Add(New OutputPort(Me, "MotionFault", PortType.Numeric))
+            Me.OutputPorts.Add(New OutputPort(Me, "MotionReliability", PortType.Numeric))
+            Me.OutputPorts.Add(New OutputPort(Me, "MotionInAlarm", PortType.Numeric))
 
             'Output
-            Me.OutputPorts.Add(New OutputPort(Me, "Number", Configuration.Common.PortType.Numeric))
+            Me.OutputPorts.Add(New OutputPort(Me, "Number", PortType.Numeric))
 
             'Define unit conversions for elevation input
             ElevationInput.Configuration.UnitConversion = New PortUnitConversionInfo(EngineeringUnits.Feet, EngineeringUnits.Feet, True, False)

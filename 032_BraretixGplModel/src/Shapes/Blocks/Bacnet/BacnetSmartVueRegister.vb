@@ -133,7 +133,7 @@ Namespace Shapes.Blocks.Bacnet
       CreatePorts()
       Index = 0
       ' Update is boolean. Like the other formats, this is set only for new blocks, not on load.
-      UpdateOutput.Format = New Braretix.Network.Data.Formats.BooleanFormat()
+      UpdateOutput.Format = New BooleanFormat()
     End Sub
 
     Protected Sub New(info As System.Runtime.Serialization.SerializationInfo, context As System.Runtime.Serialization.StreamingContext)
@@ -148,15 +148,15 @@ Namespace Shapes.Blocks.Bacnet
       Properties.Add(New LimitedResourceProperty("ModuleIndex", GetType(BacnetSmartVueModuleResource)))
       ' As in BacnetSmartVueCondition, the module index is not resource-managed.
       IndexProperty.DisableResourceManagement = True
-      Properties.Add(New Braretix.Gpl.Model.Properties.StringProperty("Register", String.Empty))
+      Properties.Add(New StringProperty("Register", String.Empty))
 
     End Sub
 
     Private Sub CreatePorts()
-      InputPorts.Add(New Braretix.Gpl.Model.InputPort(Me, "Input", Braretix.Gpl.Model.PortType.Numeric, False, 1))
+      InputPorts.Add(New InputPort(Me, "Input", PortType.Numeric, False, 1))
 
-      OutputPorts.Add(New Braretix.Gpl.Model.OutputPort(Me, "Output", Braretix.Gpl.Model.PortType.Numeric, False))
-      OutputPorts.Add(New Braretix.Gpl.Model.OutputPort(Me, "Update", Braretix.Gpl.Model.PortType.Numeric, False))
+      OutputPorts.Add(New OutputPort(Me, "Output", PortType.Numeric, False))
+      OutputPorts.Add(New OutputPort(Me, "Update", PortType.Numeric, False))
       UpdateOutput.Visible = False
     End Sub
 

@@ -242,7 +242,7 @@ Public Class BacnetWirelessModule
 
 				' Analog inputs get a hidden setpoint input and binary inputs get a hidden alarm
 				' value input. Any other object type gets only the InAlarm output below.
-				If wirelessInput.GetObjectType() = BacnetObjectType.AnalogInput Then
+				If wirelessInput.GetObjectType() = BacnetObjectType.Analog Then
 					Dim inputSetPointPort = New InputPort(Me, String.Format("{0}{1}", sInputName, AlarmSetpointPortSuffix), PortType.Numeric)
 					inputSetPointPort.Visible = False
 					InputPorts.Add(inputSetPointPort)

@@ -195,14 +195,14 @@ Namespace Shapes.Blocks.Bacnet
         ''' <remarks></remarks>
         Private Sub CreatePorts()
             'Input ports
-            Me.InputPorts.Add(New InputPort(Me, "Priority", Configuration.Common.PortType.Numeric, False, 1))
-            Me.InputPorts.Add(New InputPort(Me, "Input", Configuration.Common.PortType.Numeric, False, 2))
-            Me.InputPorts.Add(New InputPort(Me, "Trigger", Configuration.Common.PortType.Numeric, False, 3))
+            Me.InputPorts.Add(New InputPort(Me, "Priority", PortType.Numeric, False, 1))
+            Me.InputPorts.Add(New InputPort(Me, "Input", PortType.Numeric, False, 2))
+            Me.InputPorts.Add(New InputPort(Me, "Trigger", PortType.Numeric, False, 3))
 
             'output ports
-            Me.OutputPorts.Add(New OutputPort(Me, "Output", Configuration.Common.PortType.Numeric))
-            Me.OutputPorts.Add(New OutputPort(Me, "Status", Configuration.Common.PortType.Numeric))
-            Me.OutputPorts.Add(New OutputPort(Me, "Update", Configuration.Common.PortType.Numeric))
+            Me.OutputPorts.Add(New OutputPort(Me, "Output", PortType.Numeric))
+            Me.OutputPorts.Add(New OutputPort(Me, "Status", PortType.Numeric))
+            Me.OutputPorts.Add(New OutputPort(Me, "Update", PortType.Numeric))
 
             'Configure the ports
             PriorityInput.DefaultValue = New DefaultValueInfo(14.0)

@@ -59,8 +59,8 @@ Namespace Shapes.Blocks.Bacnet
 
     Private Sub CreatePorts()
       ' Input and output both use MeasurementUnits.Disabled.
-      CreateMemoryElementInput("Input", Braretix.Network.Data.MeasurementUnits.Disabled, False)
-      CreateMemoryElementOutput("Output", Braretix.Network.Data.MeasurementUnits.Disabled)
+      CreateMemoryElementInput("Input", Compilation.Bacnet.BacnetMemoryElement.SmartVueCondition, False)
+      CreateMemoryElementOutput("Output", Compilation.Bacnet.BacnetMemoryElement.SmartVueCondition)
     End Sub
 
     Public Overrides Function Clone() As Braretix.Gpl.Model.Shapes.Shape

@@ -59,7 +59,7 @@ Namespace Shapes.Blocks.Bacnet
 
       ' Update is boolean. The format is set only in the parameterless constructor; the
       ' serialization constructor does not repeat it.
-      UpdateOutput.Format = New Braretix.Network.Data.Formats.BooleanFormat
+      UpdateOutput.Format = New BooleanFormat
 
     End Sub
 
@@ -70,9 +70,9 @@ Namespace Shapes.Blocks.Bacnet
 
     Private Sub CreatePorts()
       ' The value ports use NumberOfWords, while Update uses ResetCount.
-      CreateMemoryElementInput("Input", Braretix.Network.Data.MeasurementUnits.NumberOfWords, False)
-      CreateMemoryElementOutput("Output", Braretix.Network.Data.MeasurementUnits.NumberOfWords)
-      CreateMemoryElementOutput("Update", Braretix.Network.Data.MeasurementUnits.ResetCount)
+      CreateMemoryElementInput("Input", Compilation.Bacnet.BacnetMemoryElement.SmartVueRegister, False)
+      CreateMemoryElementOutput("Output", Compilation.Bacnet.BacnetMemoryElement.SmartVueRegister)
+      CreateMemoryElementOutput("Update", Compilation.Bacnet.BacnetMemoryElement.SmartVueRegisterUpdate)
     End Sub
 
     Public Overrides Function Clone() As Braretix.Gpl.Model.Shapes.Shape

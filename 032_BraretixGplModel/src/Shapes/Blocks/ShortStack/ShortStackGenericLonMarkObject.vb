@@ -361,7 +361,7 @@ Namespace Shapes.Blocks.ShortStack
           outPort.Format = New EngineeringUnitsFormat(UnitsManager.GetUnit(EngineeringUnits.DegreeCelsiusDifferential))
         End If
       ElseIf format.TypeName.ToLower = "snvt_switch" AndAlso node.Name.ToLower = "state" Then
-        outPort.Format = New EnumFormat("DE", DrfEnumerationManager.Instance.GetEnumeration(FileScope.None, ProgramIdInfo.Empty, 41).Key)
+        outPort.Format = New EnumFormat("DE", DrfEnumerationManager.Instance.GetEnumeration(FileScope.Standard, ProgramIdInfo.Empty, 41).Key)
       Else
         specialFormat = False
       End If

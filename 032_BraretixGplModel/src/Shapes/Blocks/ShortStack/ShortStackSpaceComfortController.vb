@@ -304,7 +304,7 @@ Namespace Shapes.Blocks.ShortStack
 
       ' UnitMode is shown as a named enumeration taken from the private enumeration set, not as a
       ' plain number.
-      UnitModeOutput.Format = New EnumFormat("DE", CustomEnumerations.Lon.DrfEnumerationManager.Instance.GetEnumeration(Braretix.Network.Data.Lon.Drf.FileScope.Private, Braretix.Network.Data.Lon.ProgramIdInfo.Empty, 14).Key)
+      UnitModeOutput.Format = New EnumFormat("DE", CustomEnumerations.Lon.DrfEnumerationManager.Instance.GetEnumeration(Braretix.Network.Data.Lon.Drf.FileScope.Standard, Braretix.Network.Data.Lon.ProgramIdInfo.Empty, 14).Key)
     End Sub
 
 #Region "Serialization"
