@@ -119,7 +119,7 @@ Namespace Shapes.Blocks
                 ' The format starts from the BTU/lb unit. The US branch swaps it for the base US
                 ' unit of that unit's group.
                 Dim unitFormat As New EngineeringUnitsFormat(EngineeringUnits.EnthalpyBtuLb)
-                If MeasurementSystem = MeasurementSystem.US Then
+                If Value = MeasurementSystem.US Then
                     OutputPorts(0).Format = New EngineeringUnitsFormat(unitFormat.Units.Group.BaseUsUnit)
                 Else
                     OutputPorts(0).Format = unitFormat

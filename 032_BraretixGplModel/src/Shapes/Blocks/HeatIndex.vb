@@ -112,7 +112,7 @@ Namespace Shapes.Blocks
                 ' The US format is derived from the base US unit of the Celsius unit's group
                 ' rather than being named directly.
                 Dim unitFormat As New EngineeringUnitsFormat(EngineeringUnits.DegreeCelsius)
-                If MeasurementSystem = MeasurementSystem.US Then
+                If Value = MeasurementSystem.US Then
                     OutputPorts(0).Format = New EngineeringUnitsFormat(unitFormat.Units.Group.BaseUsUnit)
                 Else
                     OutputPorts(0).Format = unitFormat

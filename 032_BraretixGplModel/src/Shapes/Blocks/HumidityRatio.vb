@@ -120,7 +120,7 @@ Namespace Shapes.Blocks
                 ' The format starts from the Humidity unit. The US branch replaces it with the
                 ' base US unit of its group.
                 Dim unitFormat As New EngineeringUnitsFormat(EngineeringUnits.Humidity)
-                If MeasurementSystem = MeasurementSystem.US Then
+                If Value = MeasurementSystem.US Then
                     OutputPorts(0).Format = New EngineeringUnitsFormat(unitFormat.Units.Group.BaseUsUnit)
                 Else
                     OutputPorts(0).Format = unitFormat

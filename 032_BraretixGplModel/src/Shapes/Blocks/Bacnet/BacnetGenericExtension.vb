@@ -195,14 +195,14 @@ Public Class BacnetGenericExtension
 
                     ' Direction is a flag set. A register with both bits gets an output and an
                     ' input sharing the same name.
-                    If ((registerResource.RegisterResourceInfo.Direction And Common.GenericExtensionDirection.Output) > 0) Then
+                    If ((registerResource.RegisterResourceInfo.Direction And Common.GenericExtensionRegisterDirection.Output) > 0) Then
                         Dim outputPort = New OutputPort(Me, bitfield.Name, PortType.Numeric)
 
                         InitializePort(outputPort, bitfield)
                         OutputPorts.Add(outputPort)
                     End If
 
-                    If ((registerResource.RegisterResourceInfo.Direction And Common.GenericExtensionDirection.Input) > 0) Then
+                    If ((registerResource.RegisterResourceInfo.Direction And Common.GenericExtensionRegisterDirection.Input) > 0) Then
                         Dim inputPort = New InputPort(Me, bitfield.Name, PortType.Numeric, False, 1)
                         InitializePort(inputPort, bitfield)
                         InputPorts.Add(inputPort)
@@ -210,7 +210,7 @@ Public Class BacnetGenericExtension
 
                 Next
             Else
-                If ((registerResource.RegisterResourceInfo.Direction And Common.GenericExtensionDirection.Output) > 0) Then
+                If ((registerResource.RegisterResourceInfo.Direction And Common.GenericExtensionRegisterDirection.Output) > 0) Then
                     Dim outputPort = New OutputPort(Me, registerResource.RegisterResourceInfo.Name, PortType.Numeric)
                     ' InitializePort can overwrite this format when the field has a unit or an
                     ' enum key.
@@ -220,7 +220,7 @@ Public Class BacnetGenericExtension
                     OutputPorts.Add(outputPort)
                 End If
 
-                If ((registerResource.RegisterResourceInfo.Direction And Common.GenericExtensionDirection.Input) > 0) Then
+                If ((registerResource.RegisterResourceInfo.Direction And Common.GenericExtensionRegisterDirection.Input) > 0) Then
                     Dim inputPort = New InputPort(Me, registerResource.RegisterResourceInfo.Name, PortType.Numeric, False, 1)
                     InitializePort(inputPort, registerResource.RegisterResourceInfo)
                     InputPorts.Add(inputPort)
@@ -296,13 +296,13 @@ Public Class BacnetGenericExtension
                         Continue For
                     End If
 
-                    If ((registerInfo.Direction And Common.GenericExtensionDirection.Output) > 0) Then
+                    If ((registerInfo.Direction And Common.GenericExtensionRegisterDirection.Output) > 0) Then
                         ' Ports are found by register or bitfield name.
                         ' ChangePortMeasurementSystem ignores a lookup that returns Nothing.
                         ChangePortMeasurementSystem(OutputPorts(bitfield.Name), newSystem, CType(bitfield.SiUnit, EngineeringUnits))
                     End If
 
-                    If ((registerInfo.Direction And Common.GenericExtensionDirection.Input) > 0) Then
+                    If ((registerInfo.Direction And Common.GenericExtensionRegisterDirection.Input) > 0) Then
                         ChangePortMeasurementSystem(InputPorts(bitfield.Name), newSystem, CType(bitfield.SiUnit, EngineeringUnits))
                     End If
                 Next
@@ -311,11 +311,11 @@ Public Class BacnetGenericExtension
                     Continue For
                 End If
 
-                If ((registerInfo.Direction And Common.GenericExtensionDirection.Output) > 0) Then
+                If ((registerInfo.Direction And Common.GenericExtensionRegisterDirection.Output) > 0) Then
                     ChangePortMeasurementSystem(OutputPorts(registerInfo.Name), newSystem, CType(registerInfo.SiUnit, EngineeringUnits))
                 End If
 
-                If ((registerInfo.Direction And Common.GenericExtensionDirection.Input) > 0) Then
+                If ((registerInfo.Direction And Common.GenericExtensionRegisterDirection.Input) > 0) Then
                     ChangePortMeasurementSystem(InputPorts(registerInfo.Name), newSystem, CType(registerInfo.SiUnit, EngineeringUnits))
                 End If
             End If
