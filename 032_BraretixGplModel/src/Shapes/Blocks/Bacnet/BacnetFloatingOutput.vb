@@ -290,7 +290,7 @@ Namespace Shapes.Blocks.Bacnet
 
       ' An unconnected Priority input defaults to 14, and that default is linked to the Position
       ' input.
-      PriorityInput.DefaultValue = New Braretix.Gpl.Model.DefaultValueInfo(14.0)
+      PriorityInput.DefaultValue = New DefaultValueInfo(14.0)
       PriorityInput.DefaultValue.ConditionalLinkedPorts.Add(PositionInput)
 
       PositionOutput.SetIsPrimary(True)
