@@ -58,7 +58,7 @@ Namespace Shapes.Blocks.Bacnet
     End Sub
 
     Private Sub CreatePorts()
-      ' Input and output both use MeasurementUnits.Disabled.
+      ' Input and output both use SmartVueCondition.
       CreateMemoryElementInput("Input", Compilation.Bacnet.BacnetMemoryElement.SmartVueCondition, False)
       CreateMemoryElementOutput("Output", Compilation.Bacnet.BacnetMemoryElement.SmartVueCondition)
     End Sub

@@ -69,7 +69,7 @@ Namespace Shapes.Blocks.Bacnet
     End Sub
 
     Private Sub CreatePorts()
-      ' The value ports use NumberOfWords, while Update uses ResetCount.
+      ' The value ports use SmartVueRegister, while Update uses SmartVueRegisterUpdate.
       CreateMemoryElementInput("Input", Compilation.Bacnet.BacnetMemoryElement.SmartVueRegister, False)
       CreateMemoryElementOutput("Output", Compilation.Bacnet.BacnetMemoryElement.SmartVueRegister)
       CreateMemoryElementOutput("Update", Compilation.Bacnet.BacnetMemoryElement.SmartVueRegisterUpdate)
