@@ -131,7 +131,7 @@ Public Class DrfFormat
   Public Function GetUnits(ByVal project As Project) As String
     If project Is Nothing Then
       ' This case should only happen if in test mode.
-      Return GetUnits(MeasurementSystem.SI)
+      Return GetUnits(MeasurementSystem.Metric)
     Else
       Return GetUnits(project.MeasurementSystem)
     End If

@@ -104,7 +104,7 @@ Namespace Shapes.Blocks
 
                 'Output: The multiplier and offset will be calculated automatically by the base object.
 
-                If value = Braretix.Network.Data.MeasurementSystem.UnitedStates Then 'Convert to US unit.
+                If value = Braretix.Network.Data.MeasurementSystem.US Then 'Convert to US unit.
                     ' This branches on value, not on the project's system. The cast needs the
                     ' output conversion to stay a PortUnitConversionInfo, or it throws
                     ' InvalidCastException.

@@ -111,7 +111,7 @@ Namespace Shapes.Blocks
                 Me.OutputPorts(0).Configuration.UnitConversion.ChangeMeasurementSystem(value)
 
                 ' Values Output
-                If MeasurementSystem = Braretix.Network.Data.MeasurementSystem.UnitedStates Then
+                If MeasurementSystem = Braretix.Network.Data.MeasurementSystem.US Then
                     ' The format names units directly, while the conversion uses the group's base
                     ' units. Both branches follow the getter, so the project must already hold the
                     ' new system.

@@ -108,7 +108,7 @@ Namespace Shapes.Blocks
                 Dim dewpoint_output_format As New EngineeringUnitsFormat(Braretix.Network.Data.Units.EngineeringUnits.TemperatureDegreeCelsius)
                 ' This reads the getter, which is the project's system, not value. The project
                 ' must already hold the new system when this setter runs.
-                If MeasurementSystem = Braretix.Network.Data.MeasurementSystem.UnitedStates Then
+                If MeasurementSystem = Braretix.Network.Data.MeasurementSystem.US Then
                     Me.OutputPorts(0).Format = New EngineeringUnitsFormat(dewpoint_output_format.Units.Group.BaseUsUnit)
                 Else
                     Me.OutputPorts(0).Format = dewpoint_output_format

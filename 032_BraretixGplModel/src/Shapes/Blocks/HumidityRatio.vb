@@ -87,8 +87,8 @@ Namespace Shapes.Blocks
             ' The output uses the Humidity unit, and the setter below maps it to that group's base
             ' US unit.
             OutputPorts(0).Configuration.UnitConversion =
-                 New PortUnitConversionInfo(EngineeringUnits.Humidity,
-                                            EngineeringUnits.Humidity, False, True)
+                 New PortUnitConversionInfo(EngineeringUnits.GramsOfWaterPerKilogramDryAir,
+                                            EngineeringUnits.GramsOfWaterPerKilogramDryAir, False, True)
         End Sub
 
         ''' <summary>
@@ -119,7 +119,7 @@ Namespace Shapes.Blocks
 
                 ' The format starts from the Humidity unit. The US branch replaces it with the
                 ' base US unit of its group.
-                Dim unitFormat As New EngineeringUnitsFormat(EngineeringUnits.Humidity)
+                Dim unitFormat As New EngineeringUnitsFormat(EngineeringUnits.GramsOfWaterPerKilogramDryAir)
                 If Value = MeasurementSystem.US Then
                     OutputPorts(0).Format = New EngineeringUnitsFormat(unitFormat.Units.Group.BaseUsUnit)
                 Else

@@ -287,7 +287,7 @@ Namespace Shapes.Blocks
         Private Function AutoSelectUnit(ByVal system As MeasurementSystem, ByVal unit As Units.Unit, ByVal auto As Boolean) As Units.Unit
             If auto Then
 
-                If system = MeasurementSystem.UnitedStates Then
+                If system = MeasurementSystem.US Then
                     If unit.Group.BaseUsUnit IsNot Nothing Then
                         Return unit.Group.BaseUsUnit
                     End If

@@ -114,7 +114,7 @@ Namespace Shapes.Blocks
                 InputPorts("Press").Configuration.UnitConversion.ChangeMeasurementSystem(Value)
                 InputPorts("Enthalpy").Configuration.UnitConversion.ChangeMeasurementSystem(Value)
                 ' The output format is PercentHumidity whichever measurement system is set.
-                OutputPorts(0).Format = New EngineeringUnitsFormat(EngineeringUnits.PercentHumidity)
+                OutputPorts(0).Format = New EngineeringUnitsFormat(EngineeringUnits.PercentRelativeHumidity)
             End Set
         End Property
 

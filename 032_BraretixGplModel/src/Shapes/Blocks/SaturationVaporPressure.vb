@@ -77,8 +77,8 @@ Namespace Shapes.Blocks
             ' Unlike the other HVAC blocks, this output is not switched by
             ' ChangeMeasurementSystem. The setter below sets its target unit directly.
             OutputPorts(0).Configuration.UnitConversion =
-                New PortUnitConversionInfo(EngineeringUnits.Kpa,
-                                           EngineeringUnits.Kpa, False, False)
+                New PortUnitConversionInfo(EngineeringUnits.Kilopascals,
+                                           EngineeringUnits.Kilopascals, False, False)
         End Sub
 
         ''' <summary>
@@ -111,8 +111,8 @@ Namespace Shapes.Blocks
                     CType(OutputPorts(0).Configuration.UnitConversion, PortUnitConversionInfo).TargetUnit = UnitsManager.GetUnit(EngineeringUnits.Psi)
                     OutputPorts(0).Format = New EngineeringUnitsFormat(EngineeringUnits.Psi)
                 Else
-                    CType(OutputPorts(0).Configuration.UnitConversion, PortUnitConversionInfo).TargetUnit = UnitsManager.GetUnit(EngineeringUnits.Kpa)
-                    OutputPorts(0).Format = New EngineeringUnitsFormat(EngineeringUnits.Kpa)
+                    CType(OutputPorts(0).Configuration.UnitConversion, PortUnitConversionInfo).TargetUnit = UnitsManager.GetUnit(EngineeringUnits.Kilopascals)
+                    OutputPorts(0).Format = New EngineeringUnitsFormat(EngineeringUnits.Kilopascals)
                 End If
             End Set
         End Property

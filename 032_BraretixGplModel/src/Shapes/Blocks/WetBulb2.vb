@@ -107,7 +107,7 @@ Namespace Shapes.Blocks
                 Dim dewpoint_output_format As New EngineeringUnitsFormat(Braretix.Network.Data.Units.EngineeringUnits.TemperatureDegreeCelsius)
                 ' This branches on the project's system through the getter, not on value. The
                 ' project must already hold the new system when this setter runs.
-                If MeasurementSystem = Braretix.Network.Data.MeasurementSystem.UnitedStates Then
+                If MeasurementSystem = Braretix.Network.Data.MeasurementSystem.US Then
                     Me.OutputPorts(0).Format = New EngineeringUnitsFormat(dewpoint_output_format.Units.Group.BaseUsUnit)
                 Else
                     Me.OutputPorts(0).Format = dewpoint_output_format

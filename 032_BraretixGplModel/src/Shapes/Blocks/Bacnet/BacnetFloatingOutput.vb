@@ -241,10 +241,10 @@ Namespace Shapes.Blocks.Bacnet
       OpenStateOutput.Format = New BooleanFormat()
       CloseStateOutput.Format = New BooleanFormat()
       OpenOverrideSwitch.Format = GeneralEnumerationManager.Instance.GetEnumerationFormat("Bacnet.Controllers.OverrideSwitch")
-      OpenOverridePotentiometer.Format = New EngineeringUnitsFormat(UnitsManager.GetUnit(EngineeringUnits.UNITS_PERCENTS))
+      OpenOverridePotentiometer.Format = New EngineeringUnitsFormat(UnitsManager.GetUnit(EngineeringUnits.Percent))
       OpenEffectiveOutput.Format = New BooleanFormat()
       CloseOverrideSwitch.Format = GeneralEnumerationManager.Instance.GetEnumerationFormat("Bacnet.Controllers.OverrideSwitch")
-      CloseOverridePotentiometer.Format = New EngineeringUnitsFormat(UnitsManager.GetUnit(EngineeringUnits.UNITS_PERCENTS))
+      CloseOverridePotentiometer.Format = New EngineeringUnitsFormat(UnitsManager.GetUnit(EngineeringUnits.Percent))
       CloseEffectiveOutput.Format = New BooleanFormat()
       ' Both priority outputs use the standard BACnet priority enumeration.
       OpenPriorityOutput.Format = GeneralEnumerationManager.Instance.GetEnumerationFormat("Bacnet.Standard.Priority")

@@ -494,12 +494,12 @@ Namespace Shapes.Blocks.Bacnet
             ' none, so a block never passed a resource has no temperature unit.
             If resource IsNot Nothing Then
                 ' Only Imperial selects Fahrenheit. Any other measurement system gets Celsius.
-                If resource.Project.MeasurementSystem = MeasurementSystem.Imperial Then
-                    SensorSpaceTempOutput.Format = New EngineeringUnitsFormat(UnitsManager.GetUnit(EngineeringUnits.Fahrenheit))
-                    RemoteSpaceTempOutput.Format = New EngineeringUnitsFormat(UnitsManager.GetUnit(EngineeringUnits.Fahrenheit))
+                If resource.Project.MeasurementSystem = MeasurementSystem.US Then
+                    SensorSpaceTempOutput.Format = New EngineeringUnitsFormat(UnitsManager.GetUnit(EngineeringUnits.DegreesFahrenheit))
+                    RemoteSpaceTempOutput.Format = New EngineeringUnitsFormat(UnitsManager.GetUnit(EngineeringUnits.DegreesFahrenheit))
                 Else
-                    SensorSpaceTempOutput.Format = New EngineeringUnitsFormat(UnitsManager.GetUnit(EngineeringUnits.Celsius))
-                    RemoteSpaceTempOutput.Format = New EngineeringUnitsFormat(UnitsManager.GetUnit(EngineeringUnits.Celsius))
+                    SensorSpaceTempOutput.Format = New EngineeringUnitsFormat(UnitsManager.GetUnit(EngineeringUnits.DegreesCelsius))
+                    RemoteSpaceTempOutput.Format = New EngineeringUnitsFormat(UnitsManager.GetUnit(EngineeringUnits.DegreesCelsius))
                 End If
             End If
         End Sub

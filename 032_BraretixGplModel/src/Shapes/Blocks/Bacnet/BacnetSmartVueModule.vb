@@ -624,10 +624,10 @@ Namespace Shapes.Blocks.Bacnet
 
             ' Any value other than Imperial, including Unknown, gives Celsius. resource.Project is
             ' dereferenced without a check, so the resource must belong to a project.
-            If resource.Project.MeasurementSystem = MeasurementSystem.Imperial Then
+            If resource.Project.MeasurementSystem = MeasurementSystem.US Then
                 Me.SpaceTempOutput.Format = New EngineeringUnitsFormat(UnitsManager.GetUnit(EngineeringUnits.DegreesFahrenheit))
             Else
-                Me.SpaceTempOutput.Format = New EngineeringUnitsFormat(UnitsManager.GetUnit(EngineeringUnits.DegreesCelcius))
+                Me.SpaceTempOutput.Format = New EngineeringUnitsFormat(UnitsManager.GetUnit(EngineeringUnits.DegreesCelsius))
             End If
 
             ' An unsupported sensor makes the main output both program-only and hidden; a
@@ -739,7 +739,7 @@ Namespace Shapes.Blocks.Bacnet
         Private Property MeasurementSystem As MeasurementSystem Implements IMeasurementConvertible.MeasurementSystem
             Get
                 ' With no project the block reports Unknown.
-                Return If(Project IsNot Nothing, Project.MeasurementSystem, MeasurementSystem.Unknown)
+                Return If(Project IsNot Nothing, Project.MeasurementSystem, MeasurementSystem.Metric)
             End Get
             Set(ByVal value As MeasurementSystem)
                 ' The setter stores nothing. It only switches the elevation input's conversion,

@@ -40,8 +40,8 @@ Namespace Shapes.Blocks.Bacnet
 
             ' These keys must match the names added in CreatePorts exactly. Translation values are
             ' shown in millimetres.
-            OutputPorts("Translation").Format = New EngineeringUnitsFormat(EngineeringUnits.Millimeter)
-            OutputPorts("TranslationFeedback").Format = New EngineeringUnitsFormat(EngineeringUnits.Millimeter)
+            OutputPorts("Translation").Format = New EngineeringUnitsFormat(EngineeringUnits.Millimeters)
+            OutputPorts("TranslationFeedback").Format = New EngineeringUnitsFormat(EngineeringUnits.Millimeters)
             OutputPorts("TranslationOutOfService").Format = New BooleanFormat()
             OutputPorts("TranslationFault").Format = New BooleanFormat()
             ' The reliability and priority outputs use the standard BACnet enumerations. The other
@@ -50,8 +50,8 @@ Namespace Shapes.Blocks.Bacnet
             OutputPorts("TranslationPriority").Format = GeneralEnumerationManager.Instance.GetEnumerationFormat("Bacnet.Standard.Priority")
 
             ' The rotation outputs mirror the translation outputs, but they are shown in degrees.
-            OutputPorts("Rotation").Format = New EngineeringUnitsFormat(EngineeringUnits.Degree)
-            OutputPorts("RotationFeedback").Format = New EngineeringUnitsFormat(EngineeringUnits.Degree)
+            OutputPorts("Rotation").Format = New EngineeringUnitsFormat(EngineeringUnits.DegreesAngular)
+            OutputPorts("RotationFeedback").Format = New EngineeringUnitsFormat(EngineeringUnits.DegreesAngular)
             OutputPorts("RotationOutOfService").Format = New BooleanFormat()
             OutputPorts("RotationFault").Format = New BooleanFormat()
             OutputPorts("RotationReliability").Format = GeneralEnumerationManager.Instance.GetEnumerationFormat("Bacnet.Standard.Reliability")

@@ -259,33 +259,33 @@ Namespace Shapes.Blocks.Bacnet
 
       ' Defaults are SI units (Celsius, km/h, kPa). This matches the SI fallback of the
       ' MeasurementSystem getter when there is no Project.
-      TemperatureOutput.Format = New EngineeringUnitsFormat(EngineeringUnits.UnitsDegreeCelsius)
-      TemperatureHighOutput.Format = New EngineeringUnitsFormat(EngineeringUnits.UnitsDegreeCelsius)
-      TemperatureLowOutput.Format = New EngineeringUnitsFormat(EngineeringUnits.UnitsDegreeCelsius)
-      WindSpeedOutput.Format = New EngineeringUnitsFormat(EngineeringUnits.UnitsKilometersPerHour)
-      WindGustOutput.Format = New EngineeringUnitsFormat(EngineeringUnits.UnitsKilometersPerHour)
-      WindChillOutput.Format = New EngineeringUnitsFormat(EngineeringUnits.UnitsDegreeCelsius)
-      PressureOutput.Format = New EngineeringUnitsFormat(EngineeringUnits.UnitsKiloPascals)
-      DewPointOutput.Format = New EngineeringUnitsFormat(EngineeringUnits.UnitsDegreeCelsius)
+      TemperatureOutput.Format = New EngineeringUnitsFormat(EngineeringUnits.DegreesCelsius)
+      TemperatureHighOutput.Format = New EngineeringUnitsFormat(EngineeringUnits.DegreesCelsius)
+      TemperatureLowOutput.Format = New EngineeringUnitsFormat(EngineeringUnits.DegreesCelsius)
+      WindSpeedOutput.Format = New EngineeringUnitsFormat(EngineeringUnits.KilometersPerHour)
+      WindGustOutput.Format = New EngineeringUnitsFormat(EngineeringUnits.KilometersPerHour)
+      WindChillOutput.Format = New EngineeringUnitsFormat(EngineeringUnits.DegreesCelsius)
+      PressureOutput.Format = New EngineeringUnitsFormat(EngineeringUnits.Kilopascals)
+      DewPointOutput.Format = New EngineeringUnitsFormat(EngineeringUnits.DegreesCelsius)
 
       ' Source and target units start equal, so no conversion happens until the system changes.
       ' The last flag is True here and for DewPoint, but False for WindChill, wind speed, gust and
       ' pressure. Set it per port, not per unit.
-      TemperatureOutput.Configuration.UnitConversion = New PortUnitConversionInfo(EngineeringUnits.UnitsDegreeCelsius, EngineeringUnits.UnitsDegreeCelsius, False, True)
-      TemperatureHighOutput.Configuration.UnitConversion = New PortUnitConversionInfo(EngineeringUnits.UnitsDegreeCelsius, EngineeringUnits.UnitsDegreeCelsius, False, True)
-      TemperatureLowOutput.Configuration.UnitConversion = New PortUnitConversionInfo(EngineeringUnits.UnitsDegreeCelsius, EngineeringUnits.UnitsDegreeCelsius, False, True)
+      TemperatureOutput.Configuration.UnitConversion = New PortUnitConversionInfo(EngineeringUnits.DegreesCelsius, EngineeringUnits.DegreesCelsius, False, True)
+      TemperatureHighOutput.Configuration.UnitConversion = New PortUnitConversionInfo(EngineeringUnits.DegreesCelsius, EngineeringUnits.DegreesCelsius, False, True)
+      TemperatureLowOutput.Configuration.UnitConversion = New PortUnitConversionInfo(EngineeringUnits.DegreesCelsius, EngineeringUnits.DegreesCelsius, False, True)
 
-      WindSpeedOutput.Configuration.UnitConversion = New PortUnitConversionInfo(EngineeringUnits.UnitsKilometersPerHour, EngineeringUnits.UnitsKilometersPerHour, False, False)
-      WindGustOutput.Configuration.UnitConversion = New PortUnitConversionInfo(EngineeringUnits.UnitsKilometersPerHour, EngineeringUnits.UnitsKilometersPerHour, False, False)
-      WindChillOutput.Configuration.UnitConversion = New PortUnitConversionInfo(EngineeringUnits.UnitsDegreeCelsius, EngineeringUnits.UnitsDegreeCelsius, False, False)
-      PressureOutput.Configuration.UnitConversion = New PortUnitConversionInfo(EngineeringUnits.UnitsKiloPascals, EngineeringUnits.UnitsKiloPascals, False, False)
-      DewPointOutput.Configuration.UnitConversion = New PortUnitConversionInfo(EngineeringUnits.UnitsDegreeCelsius, EngineeringUnits.UnitsDegreeCelsius, False, True)
+      WindSpeedOutput.Configuration.UnitConversion = New PortUnitConversionInfo(EngineeringUnits.KilometersPerHour, EngineeringUnits.KilometersPerHour, False, False)
+      WindGustOutput.Configuration.UnitConversion = New PortUnitConversionInfo(EngineeringUnits.KilometersPerHour, EngineeringUnits.KilometersPerHour, False, False)
+      WindChillOutput.Configuration.UnitConversion = New PortUnitConversionInfo(EngineeringUnits.DegreesCelsius, EngineeringUnits.DegreesCelsius, False, False)
+      PressureOutput.Configuration.UnitConversion = New PortUnitConversionInfo(EngineeringUnits.Kilopascals, EngineeringUnits.Kilopascals, False, False)
+      DewPointOutput.Configuration.UnitConversion = New PortUnitConversionInfo(EngineeringUnits.DegreesCelsius, EngineeringUnits.DegreesCelsius, False, True)
 
       ' Humidity and PrecipitationChance get a format but no UnitConversion, so they must never be
       ' passed to ChangePortMeasurementSystem.
-      HumidityOutput.Format = New EngineeringUnitsFormat(EngineeringUnits.UnitsPercentRelativeHumidity)
+      HumidityOutput.Format = New EngineeringUnitsFormat(EngineeringUnits.PercentRelativeHumidity)
 
-      PrecipitationChanceOutput.Format = New EngineeringUnitsFormat(EngineeringUnits.UnitsPercent)
+      PrecipitationChanceOutput.Format = New EngineeringUnitsFormat(EngineeringUnits.Percent)
 
       ' Summary and WindDirection are numeric ports shown through enumeration formats fetched by
       ' these keys.
@@ -337,16 +337,16 @@ Namespace Shapes.Blocks.Bacnet
     ''' Temperature switches from Celsius to Fahrenheit and Pressure from kPa to inHg.
     ''' </summary>
     Private Overloads Sub ChangeMeasurementSystem(ByVal newSystem As MeasurementSystem)
-      ChangePortMeasurementSystem(TemperatureOutput, newSystem, If(newSystem = MeasurementSystem.SI, EngineeringUnits.UnitsDegreeCelsius, EngineeringUnits.UnitsDegreeFahrenheit))
-      ChangePortMeasurementSystem(TemperatureHighOutput, newSystem, If(newSystem = MeasurementSystem.SI, EngineeringUnits.UnitsDegreeCelsius, EngineeringUnits.UnitsDegreeFahrenheit))
-      ChangePortMeasurementSystem(TemperatureLowOutput, newSystem, If(newSystem = MeasurementSystem.SI, EngineeringUnits.UnitsDegreeCelsius, EngineeringUnits.UnitsDegreeFahrenheit))
+      ChangePortMeasurementSystem(TemperatureOutput, newSystem, If(newSystem = MeasurementSystem.Metric, EngineeringUnits.DegreesCelsius, EngineeringUnits.DegreesFahrenheit))
+      ChangePortMeasurementSystem(TemperatureHighOutput, newSystem, If(newSystem = MeasurementSystem.Metric, EngineeringUnits.DegreesCelsius, EngineeringUnits.DegreesFahrenheit))
+      ChangePortMeasurementSystem(TemperatureLowOutput, newSystem, If(newSystem = MeasurementSystem.Metric, EngineeringUnits.DegreesCelsius, EngineeringUnits.DegreesFahrenheit))
 
-      ChangePortMeasurementSystem(WindSpeedOutput, newSystem, If(newSystem = MeasurementSystem.SI, EngineeringUnits.UnitsKilometersPerHour, EngineeringUnits.UnitsMilesPerHour))
-      ChangePortMeasurementSystem(WindGustOutput, newSystem, If(newSystem = MeasurementSystem.SI, EngineeringUnits.UnitsKilometersPerHour, EngineeringUnits.UnitsMilesPerHour))
+      ChangePortMeasurementSystem(WindSpeedOutput, newSystem, If(newSystem = MeasurementSystem.Metric, EngineeringUnits.KilometersPerHour, EngineeringUnits.MilesPerHour))
+      ChangePortMeasurementSystem(WindGustOutput, newSystem, If(newSystem = MeasurementSystem.Metric, EngineeringUnits.KilometersPerHour, EngineeringUnits.MilesPerHour))
 
-      ChangePortMeasurementSystem(WindChillOutput, newSystem, If(newSystem = MeasurementSystem.SI, EngineeringUnits.UnitsDegreeCelsius, EngineeringUnits.UnitsDegreeFahrenheit))
-      ChangePortMeasurementSystem(PressureOutput, newSystem, If(newSystem = MeasurementSystem.SI, EngineeringUnits.UnitsKiloPascals, EngineeringUnits.UnitsInchesOfMercury))
-      ChangePortMeasurementSystem(DewPointOutput, newSystem, If(newSystem = MeasurementSystem.SI, EngineeringUnits.UnitsDegreeCelsius, EngineeringUnits.UnitsDegreeFahrenheit))
+      ChangePortMeasurementSystem(WindChillOutput, newSystem, If(newSystem = MeasurementSystem.Metric, EngineeringUnits.DegreesCelsius, EngineeringUnits.DegreesFahrenheit))
+      ChangePortMeasurementSystem(PressureOutput, newSystem, If(newSystem = MeasurementSystem.Metric, EngineeringUnits.Kilopascals, EngineeringUnits.PressureInchesOfMercury))
+      ChangePortMeasurementSystem(DewPointOutput, newSystem, If(newSystem = MeasurementSystem.Metric, EngineeringUnits.DegreesCelsius, EngineeringUnits.DegreesFahrenheit))
     End Sub
 
     ''' <summary>
@@ -370,7 +370,7 @@ Namespace Shapes.Blocks.Bacnet
         If Project IsNot Nothing Then
           Return Project.MeasurementSystem
         Else
-          Return MeasurementSystem.SI
+          Return MeasurementSystem.Metric
         End If
       End Get
       Set(value As MeasurementSystem)

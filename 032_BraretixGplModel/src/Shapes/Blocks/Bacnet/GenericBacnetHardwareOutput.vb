@@ -130,11 +130,11 @@ Namespace Shapes.Blocks.Bacnet
 
             ' TimeLeft is shown in seconds and OverridePotentiometer in percent. OverrideSwitch
             ' and Priority use named enumerations.
-            Me.TimeLeftOutput.Format = New EngineeringUnitsFormat(UnitsManager.GetUnit(EngineeringUnits.units_duration_sec))
+            Me.TimeLeftOutput.Format = New EngineeringUnitsFormat(UnitsManager.GetUnit(EngineeringUnits.Seconds))
             Me.OutOfServiceOutput.Format = New BooleanFormat()
             Me.FaultOutput.Format = New BooleanFormat()
             Me.OverrideSwitch.Format = GeneralEnumerationManager.Instance.GetEnumerationFormat("Bacnet.Controllers.OverrideSwitch")
-            Me.OverridePotentiometer.Format = New EngineeringUnitsFormat(UnitsManager.GetUnit(EngineeringUnits.unit_percent))
+            Me.OverridePotentiometer.Format = New EngineeringUnitsFormat(UnitsManager.GetUnit(EngineeringUnits.Percent))
 
             Me.InAlarm.Format = New BooleanFormat()
             Me.PriorityOutput.Format = GeneralEnumerationManager.Instance.GetEnumerationFormat("Bacnet.Standard.Priority")

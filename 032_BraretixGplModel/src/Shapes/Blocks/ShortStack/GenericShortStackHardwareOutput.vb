@@ -131,14 +131,14 @@ Namespace Shapes.Blocks.ShortStack
 
             Me.PriorityOutput.Format = GeneralEnumerationManager.Instance.GetEnumerationFormat("ShortStack.Controllers.Priority")
 
-            Me.TimeLeftOutput.Format = New EngineeringUnitsFormat(UnitsManager.GetUnit(EngineeringUnits.EUnitsSeconds))
+            Me.TimeLeftOutput.Format = New EngineeringUnitsFormat(UnitsManager.GetUnit(EngineeringUnits.Seconds))
             Me.OutOfServiceOutput.Format = New BooleanFormat()
 
             Me.ReliabilityOutput.Format = GeneralEnumerationManager.Instance.GetEnumerationFormat("ShortStack.Standard.Reliability")
 
             Me.OverrideSwitch.Format = GeneralEnumerationManager.Instance.GetEnumerationFormat("ShortStack.Controllers.OverrideSwitch")
 
-            Me.OverridePotentiometer.Format = New EngineeringUnitsFormat(UnitsManager.GetUnit(EngineeringUnits.EUnitsVolts))
+            Me.OverridePotentiometer.Format = New EngineeringUnitsFormat(UnitsManager.GetUnit(EngineeringUnits.Volts))
 
         End Sub
 

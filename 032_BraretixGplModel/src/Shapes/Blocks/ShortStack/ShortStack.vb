@@ -784,7 +784,7 @@ Namespace Shapes.Blocks.ShortStack
                 If Me.Project IsNot Nothing Then
                     Return Me.Project.MeasurementSystem
                 Else
-                    Return MeasurementSystem.SI
+                    Return MeasurementSystem.Metric
                 End If
             End Get
             Set(ByVal value As Braretix.Network.Data.MeasurementSystem)
@@ -810,7 +810,7 @@ Namespace Shapes.Blocks.ShortStack
                 Dim _format As EngineeringUnitsFormat
                 ' Only SI selects Celsius, and any other system gets Fahrenheit. Input ports keep
                 ' their formats; only outputs are reformatted.
-                If value = Braretix.Network.Data.MeasurementSystem.SI Then
+                If value = Braretix.Network.Data.MeasurementSystem.Metric Then
                     _format = New EngineeringUnitsFormat(EngineeringUnits.DegreesCelsius)
                 Else
                     _format = New EngineeringUnitsFormat(EngineeringUnits.DegreesFahrenheit)

@@ -173,7 +173,7 @@ Namespace Shapes.Blocks.ShortStack
 
           ' SI formats apply when there is no project, no project properties, or the measurement
           ' system is Other. US formats apply otherwise.
-          Dim typeInfo As TypeFormatInfo = If(Project Is Nothing OrElse Project.Properties Is Nothing OrElse Project.MeasurementSystem = MeasurementSystem.Other, nv.SiFormat, nv.UsFormat)
+          Dim typeInfo As TypeFormatInfo = If(Project Is Nothing OrElse Project.Properties Is Nothing OrElse Project.MeasurementSystem = MeasurementSystem.Metric, nv.SiFormat, nv.UsFormat)
           ShortStackNetworkVariableResource.FillTreeNodeList(nodes, typeInfo.TypeRootNode)
 
           ' Only add the field index if there is more than one output port
@@ -229,7 +229,7 @@ Namespace Shapes.Blocks.ShortStack
       newOutputPort.SetIsPrimary(isUniquePort)
 
       If (TypeOf node Is ScalarTreeNode) Then
-        Me.ApplyUnitConversionForPorts(DirectCast(node, ScalarTreeNode), newInputPort, newOutputPort, If(Project Is Nothing OrElse Project.Properties Is Nothing OrElse Project.MeasurementSystem = MeasurementSystem.Other, nv.SiFormat, nv.UsFormat))
+        Me.ApplyUnitConversionForPorts(DirectCast(node, ScalarTreeNode), newInputPort, newOutputPort, If(Project Is Nothing OrElse Project.Properties Is Nothing OrElse Project.MeasurementSystem = MeasurementSystem.Metric, nv.SiFormat, nv.UsFormat))
       ElseIf (TypeOf node Is EnumTreeNode) AndAlso (Project IsNot Nothing AndAlso Not Project.ChangingDevicePlatform) Then
         ' Enumeration formats are not assigned while the project is changing device platform.
         newOutputPort.Format = New EnumFormat("DE", DrfEnumerationManager.Instance.GetEnumeration(DirectCast(node, EnumTreeNode).Enumeration).Key)
@@ -356,9 +356,9 @@ Namespace Shapes.Blocks.ShortStack
       ' "diff" gets a differential temperature unit.
       If (format.FormatName.ToLower Like "snvt_temp*diff*") Then
         If (format.ConversionInfo.MeasurementSystem = Braretix.Network.Data.MeasurementSystem.US) Then
-          outPort.Format = New EngineeringUnitsFormat(UnitsManager.GetUnit(EngineeringUnits.DegreeFahrenheitDifferential))
+          outPort.Format = New EngineeringUnitsFormat(UnitsManager.GetUnit(EngineeringUnits.DeltaDegreesFahrenheit))
         Else
-          outPort.Format = New EngineeringUnitsFormat(UnitsManager.GetUnit(EngineeringUnits.DegreeCelsiusDifferential))
+          outPort.Format = New EngineeringUnitsFormat(UnitsManager.GetUnit(EngineeringUnits.DeltaDegreesCelsius))
         End If
       ElseIf format.TypeName.ToLower = "snvt_switch" AndAlso node.Name.ToLower = "state" Then
         outPort.Format = New EnumFormat("DE", DrfEnumerationManager.Instance.GetEnumeration(FileScope.Standard, ProgramIdInfo.Empty, 41).Key)
@@ -540,7 +540,7 @@ Namespace Shapes.Blocks.ShortStack
         If Me.Project IsNot Nothing Then Return Me.Project.MeasurementSystem
         ' With no project this reports Other, the same case in which port creation picks SI
         ' formats.
-        Return Braretix.Network.Data.MeasurementSystem.Other
+        Return Braretix.Network.Data.MeasurementSystem.Metric
       End Get
       Set(ByVal value As MeasurementSystem)
         ' Update unit conversion quantities
@@ -563,7 +563,7 @@ Namespace Shapes.Blocks.ShortStack
         If nvInfo IsNot Nothing AndAlso TypeOf nvInfo.TreeNode Is ScalarTreeNode Then
           ' Scalar NV outputs are rebuilt from the format for the new system, which replaces both
           ' their conversion and their display format.
-          Me.ApplyUnitConversionForPorts(DirectCast(nvInfo.TreeNode, Braretix.Network.Data.Lon.Drf.ScalarTreeNode), Nothing, outPort, If(value = Braretix.Network.Data.MeasurementSystem.Other, nvInfo.ProfileNetworkVariable.SiFormat, nvInfo.ProfileNetworkVariable.UsFormat))
+          Me.ApplyUnitConversionForPorts(DirectCast(nvInfo.TreeNode, Braretix.Network.Data.Lon.Drf.ScalarTreeNode), Nothing, outPort, If(value = Braretix.Network.Data.MeasurementSystem.Metric, nvInfo.ProfileNetworkVariable.SiFormat, nvInfo.ProfileNetworkVariable.UsFormat))
         ElseIf outPort.Configuration.UnitConversion IsNot Nothing Then
           ' Update output conversions
           outPort.Configuration.UnitConversion.ChangeMeasurementSystem(value)

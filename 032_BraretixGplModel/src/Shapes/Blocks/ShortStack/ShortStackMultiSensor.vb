@@ -350,7 +350,7 @@ Namespace Shapes.Blocks.ShortStack
 
 			' Space temperature outputs get no unit here. UpdateContent sets Fahrenheit or Celsius
 			' once the project's measurement system is known.
-			Me.SensorLuxLevelOutput.Format = New EngineeringUnitsFormat(UnitsManager.GetUnit(EngineeringUnits.LuminousFlux))
+			Me.SensorLuxLevelOutput.Format = New EngineeringUnitsFormat(UnitsManager.GetUnit(EngineeringUnits.Luxes))
 			Me.SensorLuxLevelReliabilityOutput.Format = GeneralEnumerationManager.Instance.GetEnumerationFormat("ShortStack.Standard.Reliability")
 			Me.SensorLuxLevelOutOfServiceOutput.Format = New BooleanFormat()
 			Me.SensorLuxLevelFaultOutput.Format = New BooleanFormat()
@@ -495,13 +495,13 @@ Namespace Shapes.Blocks.ShortStack
          ' Any measurement system other than US gets Celsius.
          If resource.Project.MeasurementSystem = MeasurementSystem.US Then
             ' Units
-            Me.SensorSpaceTempOutput.Format = New EngineeringUnitsFormat(UnitsManager.GetUnit(EngineeringUnits.Fahrenheit))
-            Me.RemoteSpaceTempOutput.Format = New EngineeringUnitsFormat(UnitsManager.GetUnit(EngineeringUnits.Fahrenheit))
+            Me.SensorSpaceTempOutput.Format = New EngineeringUnitsFormat(UnitsManager.GetUnit(EngineeringUnits.DegreesFahrenheit))
+            Me.RemoteSpaceTempOutput.Format = New EngineeringUnitsFormat(UnitsManager.GetUnit(EngineeringUnits.DegreesFahrenheit))
 
          Else
             ' Units
-            Me.SensorSpaceTempOutput.Format = New EngineeringUnitsFormat(UnitsManager.GetUnit(EngineeringUnits.Celsius))
-            Me.RemoteSpaceTempOutput.Format = New EngineeringUnitsFormat(UnitsManager.GetUnit(EngineeringUnits.Celsius))
+            Me.SensorSpaceTempOutput.Format = New EngineeringUnitsFormat(UnitsManager.GetUnit(EngineeringUnits.DegreesCelsius))
+            Me.RemoteSpaceTempOutput.Format = New EngineeringUnitsFormat(UnitsManager.GetUnit(EngineeringUnits.DegreesCelsius))
          End If
       End Sub
 

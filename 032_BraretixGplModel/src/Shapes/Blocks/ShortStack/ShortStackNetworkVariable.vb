@@ -336,10 +336,10 @@ Namespace Shapes.Blocks.ShortStack
       ' Matched on the lower-cased format name. British measurement gives degrees F, and any other
       ' system gives kelvin.
       If resource.Format.FormatName.ToLower Like "snvt_temp*diff*" Then
-        If resource.Format.ConversionInfo.MeasurementSystem = MeasurementSystem.British Then
-          outputPort.Format = New EngineeringUnitsFormat(UnitsManager.GetUnit(EngineeringUnits.DegF))
+        If resource.Format.ConversionInfo.MeasurementSystem = MeasurementSystem.US Then
+          outputPort.Format = New EngineeringUnitsFormat(UnitsManager.GetUnit(EngineeringUnits.DegreesFahrenheit))
         Else
-          outputPort.Format = New EngineeringUnitsFormat(UnitsManager.GetUnit(EngineeringUnits.K_))
+          outputPort.Format = New EngineeringUnitsFormat(UnitsManager.GetUnit(EngineeringUnits.DegreesKelvin))
         End If
       ElseIf resource.Format.TypeName.ToLower() = "snvt_switch" AndAlso node.Name.ToLower() = "state" Then
         outputPort.Format = New EnumFormat("DE", DrfEnumerationManager.Instance.GetEnumeration(0, ProgramIdInfo.Empty, 41).Key)

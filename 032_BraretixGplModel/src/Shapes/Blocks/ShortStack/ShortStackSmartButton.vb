@@ -381,7 +381,7 @@ Namespace Shapes.Blocks.ShortStack
             End If
 
             ' Any measurement system other than SI falls back to Fahrenheit.
-            If resource.Project.MeasurementSystem = Network.Data.MeasurementSystem.SI Then
+            If resource.Project.MeasurementSystem = Network.Data.MeasurementSystem.Metric Then
                 SpaceTempOutput.Format = New EngineeringUnitsFormat(Network.Data.Units.UnitsManager.GetUnit(Network.Data.Units.EngineeringUnits.GPL_SI_Temperature_Celsius))
             Else
                 SpaceTempOutput.Format = New EngineeringUnitsFormat(Network.Data.Units.UnitsManager.GetUnit(Network.Data.Units.EngineeringUnits.GPL_Imperial_Temperature_Fahrenheit))

@@ -383,7 +383,7 @@ Namespace Shapes.Blocks.ShortStack
 
 			' Humidity and CO2 units are fixed here, but SpaceTemp gets no format yet;
 			' UpdateSpaceTempPorts picks it from the project's measurement system.
-			Me.HumidityOutput.Format = New EngineeringUnitsFormat(UnitsManager.GetUnit(EngineeringUnits.RelativeHumidity))
+			Me.HumidityOutput.Format = New EngineeringUnitsFormat(UnitsManager.GetUnit(EngineeringUnits.PercentRelativeHumidity))
 			Me.HumidityOutOfServiceOutput.Format = New BooleanFormat()
 			Me.HumidityFaultOutput.Format = New BooleanFormat()
 			Me.HumidityReliabilityOutput.Format = GeneralEnumerationManager.Instance.GetEnumerationFormat("ShortStack.Standard.Reliability")
@@ -546,7 +546,7 @@ Namespace Shapes.Blocks.ShortStack
 
 			' The temperature unit is re-chosen on every update, so changing the project system
 			' switches Fahrenheit and Celsius here; resource.Project must not be Nothing.
-			If resource.Project.MeasurementSystem = MeasurementSystem.Imperial Then
+			If resource.Project.MeasurementSystem = MeasurementSystem.US Then
 				Me.SpaceTempOutput.Format = New EngineeringUnitsFormat(UnitsManager.GetUnit(EngineeringUnits.DegreesFahrenheit))
 			Else
 				Me.SpaceTempOutput.Format = New EngineeringUnitsFormat(UnitsManager.GetUnit(EngineeringUnits.DegreesCelsius))

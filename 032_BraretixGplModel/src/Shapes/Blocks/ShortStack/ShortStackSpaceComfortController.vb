@@ -515,7 +515,7 @@ Namespace Shapes.Blocks.ShortStack
       ' Only the displayed format of the two temperature outputs changes. Their unit conversion
       ' info stays Celsius. Imperial gives Fahrenheit, and any other measurement system gives
       ' Celsius.
-      If resource.Project.MeasurementSystem = MeasurementSystem.Imperial Then
+      If resource.Project.MeasurementSystem = MeasurementSystem.US Then
         NviSpaceTempOutput.Format = New EngineeringUnitsFormat(EngineeringUnits.DegreeFahrenheit)
         NvoSpaceTempOutput.Format = New EngineeringUnitsFormat(EngineeringUnits.DegreeFahrenheit)
       Else
