@@ -304,7 +304,7 @@ Namespace Shapes.Blocks.ShortStack
 
       ' UnitMode is shown as a named enumeration taken from the private enumeration set, not as a
       ' plain number.
-      UnitModeOutput.Format = New EnumFormat("DE", CustomEnumerations.Lon.DrfEnumerationManager.Instance.GetEnumeration(Braretix.Network.Data.Lon.Drf.FileScope.Private, Braretix.Network.Data.Lon.ProgramIdInfo.Empty, 14).Key)
+      UnitModeOutput.Format = New EnumFormat("DE", CustomEnumerations.Lon.DrfEnumerationManager.Instance.GetEnumeration(Braretix.Network.Data.Lon.Drf.FileScope.Standard, Braretix.Network.Data.Lon.ProgramIdInfo.Empty, 14).Key)
     End Sub
 
 #Region "Serialization"
@@ -515,7 +515,7 @@ Namespace Shapes.Blocks.ShortStack
       ' Only the displayed format of the two temperature outputs changes. Their unit conversion
       ' info stays Celsius. Imperial gives Fahrenheit, and any other measurement system gives
       ' Celsius.
-      If resource.Project.MeasurementSystem = MeasurementSystem.Imperial Then
+      If resource.Project.MeasurementSystem = MeasurementSystem.US Then
         NviSpaceTempOutput.Format = New EngineeringUnitsFormat(EngineeringUnits.DegreeFahrenheit)
         NvoSpaceTempOutput.Format = New EngineeringUnitsFormat(EngineeringUnits.DegreeFahrenheit)
       Else
