@@ -103,6 +103,24 @@ Namespace Lon.Xif
             End Set
         End Property
 
+        Public ReadOnly Property Item(ByVal index As Integer) As Field
+            Get
+                Return m_Field(index)
+            End Get
+        End Property
+
+        ''' <summary>
+        ''' The value of the field at index.
+        ''' </summary>
+        Public Property Value(ByVal index As Integer) As Object
+            Get
+                Return m_Field(index).Value
+            End Get
+            Set(value As Object)
+                m_Field(index).Value = value
+            End Set
+        End Property
+
         Public ReadOnly Property Fields() As Field()
             Get
                 Return m_Field

@@ -152,6 +152,16 @@ Namespace Lon.Xif
             End Set
         End Property
 
+        Public ReadOnly Property Item(ByVal index As Integer) As Line
+            Get
+                Return m_Line(index)
+            End Get
+        End Property
+
+        Public Function GetLine(ByVal index As Integer) As Line
+            Return m_Line(index)
+        End Function
+
         Public ReadOnly Property AllLines() As Line()
             Get
                 Return m_Line

@@ -202,7 +202,7 @@ Public Class LonMarkObject
     Friend Sub AddNetworkVariable(nv As NetworkVariable)
         ' Takes the count before adding, so the first variable gets 0 and the second 1, until
         ' Index is next set.
-        nv.LonMarkObjectNumber = Me.NetworkVariables.Count
+        nv.LonMarkMemberIndex = Me.NetworkVariables.Count
         Me.NetworkVariables.Add(nv)
 
         'Set principal network variable

@@ -3538,7 +3538,7 @@ Public Class ShortStackDevBuilder
     End Sub
 
     Private Function MovingToLast(ByVal cp As ConfigurationProperty) As Boolean
-        If cp.TypeScope > ConfigurationPropertyScope.Standard Then
+        If cp.TypeScope > FileScope.Standard Then
             If cp.TypeIndex = 7 OrElse _
                 cp.TypeIndex = 8 Then
                 Return True

@@ -613,7 +613,7 @@ Namespace Lon.Xif
             End If
 
             Dim snvtData As String
-            For Each data In standardSnvt
+            For Each data As Byte() In standardSnvt
                 Dim descriptor As String = NetworkVariableDescriptor.DisplayDescriptor(data(0))
                 Dim typeIndex As String = data(1)
                 Dim flagValue As String = String.Format("(0x{0})", data(0).ToString("X2"))

@@ -38,7 +38,7 @@ Namespace Lon.Xif
 
 
         Public Sub New()
-            MyBase.New(New LineType(New LinkTypeAttribute(ITF.Line.Config, "Config", GetType(ConfigurationPropertyDimension))))
+            MyBase.New(New LineType(New LinkTypeAttribute(0, "Config", GetType(ConfigurationPropertyDimension))))
         End Sub
 
         Public Sub New(value As LineType)
@@ -66,7 +66,7 @@ Namespace Lon.Xif
         ''' </summary>
         Public Function GetInstance() As ConfigurationProperty
 
-            Dim cp As New ConfigurationProperty(New LineType(New LinkTypeAttribute(ITF.Line.Config, "Config", GetType(ConfigurationPropertyDimension))))
+            Dim cp As New ConfigurationProperty(New LineType(New LinkTypeAttribute(0, "Config", GetType(ConfigurationPropertyDimension))))
 
             cp.Line.Copy(Me.Line)
             cp.Inherited = Inherited
@@ -77,7 +77,7 @@ Namespace Lon.Xif
             ' has no elements. Each copy takes this line plus that element's RawValue.
             If Elements.Count > 1 Then
                 For Each item As ConfigurationProperty In Elements
-                    cpI = New ConfigurationProperty(New LineType(New LinkTypeAttribute(ITF.Line.Config, "Config", GetType(ConfigurationPropertyDimension))))
+                    cpI = New ConfigurationProperty(New LineType(New LinkTypeAttribute(0, "Config", GetType(ConfigurationPropertyDimension))))
                     cpI.Line.Copy(Me.Line)
                     cpI.RawValue = item.RawValue
                     cp.Elements.Add(cpI)

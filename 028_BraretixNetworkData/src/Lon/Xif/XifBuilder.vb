@@ -491,7 +491,7 @@ Namespace Lon.Xif
 
          retValue.Synchronized = XmlTools.GetAttributeValue("synchronized", item, "false").Equals("true")
          ' Flags are stored in hexadecimal, and "&H" lets CInt parse them.
-         retValue.Flags = CType(CInt("&H" & XmlTools.GetAttributeValue("flags", item)), NetworkVariableFlags)
+         retValue.Flags = CType(CInt("&H" & XmlTools.GetAttributeValue("flags", item)), VariableFlags)
          retValue.Index = XmlTools.GetAttributeValue("index", item)
          retValue.ChangeableType = XmlTools.GetAttributeValue("changeableType", item, retValue.ChangeableType) = "true"
          retValue.IsConfigurationProperty = XmlTools.GetAttributeValue("isNci", item, retValue.IsConfigurationProperty) = "true"

@@ -54,7 +54,7 @@ Namespace Lon.Xif
             If Not HeaderLines Is Nothing Then
                 ' Field 0 is refreshed from ProgramId before writing, replacing whatever the
                 ' header held.
-                HeaderLines.GetLine(CInt(XifHeadLine.DeviceGeneral))(0).Value = ProgramId.ToString(FileScope.ManufacturerDeviceClassSubclassAndModel, True)
+                HeaderLines.GetLine(CInt(XifHeadLine.ProgramID))(0).Value = ProgramId.ToString(FileScope.ManufacturerDeviceClassSubclassAndModel, True)
                 Return HeaderLines.GetLineDefinition()
             End If
 

@@ -130,7 +130,7 @@ Namespace Lon.Xif
                 m_Name = value
                 ' Kept in step with field 1 of the DeviceGeneral header line, so header text
                 ' written later carries the new name.
-                If Not HeaderLines Is Nothing Then HeaderLines(XifHeadLine.DeviceGeneral).Fields(1).Value = value
+                If Not HeaderLines Is Nothing Then HeaderLines(XifHeadLine.FileDescription).Fields(FileDescription.Name).Value = value
             End Set
         End Property
 
@@ -145,7 +145,7 @@ Namespace Lon.Xif
                 ' Parsed on first read from DeviceGeneral field 0 with the colons removed, then
                 ' cached. Later edits to that header field do not reach the cached value.
                 If (m_ProgramId Is Nothing) Then _
-                    m_ProgramId = New ProgramIdInfo(HeaderLines(XifHeadLine.DeviceGeneral).Fields(0).Value.replace(":", ""))
+                    m_ProgramId = New ProgramIdInfo(HeaderLines(XifHeadLine.ProgramID).Fields(0).Value.replace(":", ""))
                 Return m_ProgramId
             End Get
             Set(value As ProgramIdInfo)
@@ -153,7 +153,7 @@ Namespace Lon.Xif
                 ' Writes back to the header only when both the value and HeaderLines exist.
                 ' Setting Nothing clears the cache, so the next read parses the header again.
                 If Not value Is Nothing AndAlso Not HeaderLines Is Nothing Then _
-                    HeaderLines(XifHeadLine.DeviceGeneral).Fields(0).Value = value.ToString(FileScope.ManufacturerDeviceClassSubclassAndModel)
+                    HeaderLines(XifHeadLine.ProgramID).Fields(0).Value = value.ToString(FileScope.ManufacturerDeviceClassSubclassAndModel)
             End Set
         End Property
 
@@ -327,6 +327,34 @@ Namespace Lon.Xif
             ' line.
             Return value.Replace(ControlChars.Cr, "").Replace(ControlChars.Lf, Environment.NewLine)
         End Function
+
+        ''' <summary>
+        ''' Parses the whole text: the header lines, then the sections matched by the pattern of
+        ''' GetRegularExpressionPattern. Default values are set and entities linked last.
+        ''' </summary>
+        Private Sub InitializeXif(value As String)
+            value = RemoveCommentLines(value)
+            ReadHeader(value)
+            Dim m As Match = Regex.Match(value, GetRegularExpressionPattern(value))
+            If Not m.Success Then Throw New InvalidXifFormatException("The text is not a valid xif definition.")
+
+            If m.Groups("FileName").Success Then Me.Name = m.Groups("FileName").Value
+            If m.Groups("Version").Success Then Me.Version = m.Groups("Version").Value
+            Me.ProgramId = New ProgramIdInfo(m.Groups("ProgramId").Value.Replace(":", ""))
+            If m.Groups("LonMarkObjects").Success Then AddLonMarkObjects(m.Groups("LonMarkObjects").Value.Trim())
+            If m.Groups("Tags").Success Then
+                For Each tag As String In Regex.Split(m.Groups("Tags").Value.Trim(), "(?:^|\s)TAG\s")
+                    If Not String.IsNullOrEmpty(tag.Trim()) Then MessageTags.Add(New MessageTag(tag, MessageTags.Count))
+                Next
+            End If
+            If m.Groups("NetworkVariables").Success Then AddNetworkVariables(m.Groups("NetworkVariables").Value)
+            AddConfigProperties(m.Groups("ConfigProperties").Value)
+            AddConfigurationPropertyDefaultValues(m.Groups("ConfigPropertyDefaultValues").Value.Trim())
+            AddConfigurationPropertyReadOnlyValues(m.Groups("ConfigPropertyReadOnlyValues").Value.Trim())
+            If m.Groups("NetworkVariableDefaultValues").Success Then AddNetworkVariableDefaultValues(m.Groups("NetworkVariableDefaultValues").Value.Trim())
+            SetRawValues()
+            Link()
+        End Sub
 
         Private Sub ReadHeader(value As String)
             ' Environment.NewLine is narrowed to its first character here, so the pieces can keep

@@ -320,7 +320,7 @@ Public Class XmlFirmwareManager
         fptName = Tools.ReadXmlAttribute(item, "ptfName", "")
         networkVariable.FptName = fptName
         If String.IsNullOrEmpty(fptName) Then
-            ErrorManager.LogMessage($"The nv '{networkVariable.Name}' doesn't have a fptName in Xml!", "Warning",)
+            ErrorManager.LogMessage($"The nv '{networkVariable.Name}' doesn't have a fptName in Xml!", "Warning", MessageSeverity.Warning)
         End If
         ' The member number is looked up by ptf name only when the lines gave none above 0.
         If Not String.IsNullOrEmpty(fptName) AndAlso networkVariable.LonMarkMemberNumber <= 0 Then
@@ -719,7 +719,7 @@ Public Class XmlFirmwareManager
 
         ' Cp-backed nvs take no object member number; others default to the table's.
         If Not networkVariable.IsConfigurationProperty Then
-            SetValueIfNoNull(Of Integer)(networkVariable, "LonMarkObjectMemberNumber", Tools.ReadXmlAttribute(item, "lonMarkObjectMemberNumber", table.LonMarkMemberNumber))
+            SetValueIfNoNull(Of Integer)(networkVariable, "LonMarkMemberNumber", Tools.ReadXmlAttribute(item, "lonMarkObjectMemberNumber", table.LonMarkMemberNumber))
         End If
 
         ' A text value given without rawValue is pushed through the type tree, so a value the type
@@ -793,7 +793,7 @@ Public Class XmlFirmwareManager
         CheckCpFunctionProfileTemplate(files)
         CheckNvFunctionProfileTemplate(files)
 
-        For Each lon In XifManager.LonMarkObjects
+        For Each lon As LonMarkObject In XifManager.LonMarkObjects
             CheckNvIncludedInDrf(lon.NetworkVariables, $"in the lonmark Object {lon.Name} ({lon.TypeIndex})")
         Next
 
@@ -848,7 +848,7 @@ Public Class XmlFirmwareManager
                             Case 0
                                 obj = GetConfigurationPropertyByType(fptCp.TypeIndex, fptCp.TypeScope, lmo.ConfigurationProperties)
                                 If obj Is Nothing AndAlso fptCp.Mandatory Then
-                                    ErrorManager.LogMessage(String.Format("The configuration property '{0}' was not found in LonMarkObject {1}({2})!", fptCp.Name, profileLmo.Name, profileLmo.TypeIndex), "Warning",)
+                                    ErrorManager.LogMessage(String.Format("The configuration property '{0}' was not found in LonMarkObject {1}({2})!", fptCp.Name, profileLmo.Name, profileLmo.TypeIndex), "Warning", MessageSeverity.Warning)
                                 End If
                             Case Else
                                 Dim nv As NetworkVariable = GetNetworkVariableByLonMemberNumber(fptCp.LonMarkMemberNumber, fptCp.Name, lmo.NetworkVariables)
@@ -861,7 +861,7 @@ Public Class XmlFirmwareManager
                                 End If
                                 obj = GetConfigurationPropertyByType(fptCp.TypeIndex, fptCp.TypeScope, nv.ConfigurationProperties)
                                 If obj Is Nothing AndAlso fptCp.Mandatory Then
-                                    ErrorManager.LogMessage(String.Format("The configuration property '{0}' was not found in the network variable {4} ({3}) in the LonMarkObject {1}({2})!", fptCp.Name, profileLmo.Name, profileLmo.TypeIndex, nv.LonMarkMemberNumber, nv.Table.FptName), "Warning",)
+                                    ErrorManager.LogMessage(String.Format("The configuration property '{0}' was not found in the network variable {4} ({3}) in the LonMarkObject {1}({2})!", fptCp.Name, profileLmo.Name, profileLmo.TypeIndex, nv.LonMarkMemberNumber, nv.Table.FptName), "Warning", MessageSeverity.Warning)
                                 End If
                         End Select
                         If obj Is Nothing OrElse obj.Table Is Nothing Then
@@ -1459,8 +1459,8 @@ Public Class XmlFirmwareManager
     End Sub
 
     Private Sub WriteLines(writer As XmlTextWriter, value As Lines, valueType As Type)
-        XifManager.XifFile.HeaderLines.SetLinesAvailabilities(New Integer() {Line.HeaderLine.SlaveMode, Line.HeaderLine.ProgramId, Line.HeaderLine.SleepMode, Line.HeaderLine.Interface}, False)
-        XifManager.XifFile.HeaderLines(Line.HeaderLine.Interface).SetFieldsAvailabilities(New Integer() {XifHeadLine.Field.Name, XifHeadLine.Field.File}, False)
+        XifManager.XifFile.HeaderLines.SetLinesAvailabilities(New Integer() {XifHeadLine.CopyrightInfo, XifHeadLine.ProgramID, XifHeadLine.OptionalCopyrightInfo, XifHeadLine.FileDescription}, False)
+        XifManager.XifFile.HeaderLines(XifHeadLine.FileDescription).SetFieldsAvailabilities(New Integer() {FileDescription.Name, FileDescription.File}, False)
         XifManager.XifFile.HeaderLines.WriteXml(writer, DeviceInterfaceGroup, DeviceInterfaceItem)
     End Sub
 
@@ -1471,7 +1471,7 @@ Public Class XmlFirmwareManager
         XifManager.XifFile.HeaderLines.ReadXml(root, DeviceInterfaceGroup, DeviceInterfaceItem)
         ' The program id line is parsed with its colons removed. It must be set before any type or
         ' profile lookup.
-        XifManager.XifFile.ProgramId = New ProgramIdInfo(XifManager.XifFile.HeaderLines.Item(Line.HeaderLine.ProgramId).GetLine.Replace(":", ""))
+        XifManager.XifFile.ProgramId = New ProgramIdInfo(XifManager.XifFile.HeaderLines.Item(XifHeadLine.ProgramID).GetLine.Replace(":", ""))
     End Sub
 
     Private Sub WriteHFileLine(writer As XmlTextWriter)
