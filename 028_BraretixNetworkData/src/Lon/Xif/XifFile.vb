@@ -419,47 +419,47 @@ Namespace Lon.Xif
         ''' Builds one pattern in which a named group is added only when its section marker occurs
         ''' in the text, so a file without that section still matches. Groups appear in file order:
         ''' name and version, run date, program id, objects, tags, variables, template, values,
-        ''' read-only values, NVVAL. Each section group ends at "(\r|\n){4}", that is, two line
+        ''' read-only values, NVVAL. Each section group ends at "(\r?\n){2}", that is, two line
         ''' breaks in a row.
         ''' </summary>
         Private Function GetRegularExpressionPattern(ByRef value As String) As String
             Dim regexPattern As String = "^.*"
             Dim index As Integer
             If value.IndexOf("File: ") >= 0 Then regexPattern &= "File: (?<FileName>(.+?)\.(xif|XIF|Xif))+?"
-            If value.IndexOf(" Version ") > 0 Then regexPattern &= ".*?(Xif|XIF|xif) Version\s*?(?<Version>\d*\.\d+)(.|\s)*?(\r|\n){2}"
-            If value.IndexOf(" Run on ") > 0 Then regexPattern &= "(\s|.)*?Run\s*on\s*?(?<Date>(\w{3})\s*(?<Month>\w{3})\s*(?<Day>\d*)\s*(?<Hour>\d{1,2}):(?<Minute>\d{1,2}):(?<Second>\d{1,2})\s*(?<TimeZone>[A-Za-z]+)?\s*(?<Year>\d{4}))(.|\s)*?(\r|\n){2}"
-            regexPattern &= "(\s|.)*?(?<ProgramId>(([a-fA-F0-9]{2}:){7})[a-fA-F0-9]{2})(.|\s)*?(\r|\n){2}"
+            If value.IndexOf(" Version ") > 0 Then regexPattern &= ".*?(Xif|XIF|xif) Version\s*?(?<Version>\d*\.\d+)(.|\s)*?(\r?\n)"
+            If value.IndexOf(" Run on ") > 0 Then regexPattern &= "(\s|.)*?Run\s*on\s*?(?<Date>(\w{3})\s*(?<Month>\w{3})\s*(?<Day>\d*)\s*(?<Hour>\d{1,2}):(?<Minute>\d{1,2}):(?<Second>\d{1,2})\s*(?<TimeZone>[A-Za-z]+)?\s*(?<Year>\d{4}))(.|\s)*?(\r?\n)"
+            regexPattern &= "(\s|.)*?(?<ProgramId>(([a-fA-F0-9]{2}:){7})[a-fA-F0-9]{2})(.|\s)*?(\r?\n)"
             ' A header "*" line followed directly by another "*" line means there is no object
             ' section, and the objects group is left out.
-            If value.IndexOf("*" & Environment.NewLine & "*") <= 0 Then regexPattern &= "(\s|.)*?\*(\s|\n|\r)*(?<LonMarkObjects>(.|\s)+?(\r|\n){4})+?"
+            If value.IndexOf("*" & Environment.NewLine & "*") <= 0 Then regexPattern &= "(\s|.)*?\*(\s|\n|\r|\*)*(?<LonMarkObjects>(.|\s)+?(\r?\n){2})+?"
             index = value.IndexOf(Environment.NewLine & "TAG ")
             If index > 0 Then
-                regexPattern &= "(\s|.)*?(?<Tags>\s*TAG(.|\s)+?(\r|\n){4})+?"
+                regexPattern &= "(\s|.)*?(?<Tags>\s*TAG(.|\s)+?(\r?\n){2})+?"
                 index = value.IndexOf(Environment.NewLine & "VAR ")
                 ' value is ByRef. An extra line break is inserted before the marker so the
                 ' previous section ends with the blank line its group needs.
                 If index > 0 Then value = value.Substring(0, index) & Environment.NewLine & value.Substring(index)
             End If
             index = value.IndexOf(Environment.NewLine & "VAR ")
-            If index > 0 Then regexPattern &= "(\s|.)*?(?<NetworkVariables>\s*VAR(.|\s)+?(\r|\n){4})+?"
+            If index > 0 Then regexPattern &= "(\s|.)*?(?<NetworkVariables>\s*VAR(.|\s)+?(\r?\n){2})+?"
             index = value.IndexOf("FILE template 0 2")
             If index > 0 Then
-                regexPattern &= "(\s|.)*?(?<ConfigProperties>\s*FILE template 0 2(.|\s)+?(\r|\n){4})+?"
+                regexPattern &= "(\s|.)*?(?<ConfigProperties>\s*FILE template 0 2(.|\s)+?(\r?\n){2})+?"
                 If Not value.Contains(Environment.NewLine & Environment.NewLine & "FILE template 0 2") Then value = value.Substring(0, index) & Environment.NewLine & value.Substring(index)
             End If
             index = value.IndexOf("FILE value 1 1")
             If index > 0 Then
-                regexPattern &= "(\s|.)*?\s*FILE value\s1\s1\s*(?<ConfigPropertyDefaultValues>(.|\s)+?(\r|\n){4})+?"
+                regexPattern &= "(\s|.)*?\s*FILE value\s1\s1\s*(?<ConfigPropertyDefaultValues>(.|\s)+?(\r?\n){2})+?"
                 If Not value.Contains(Environment.NewLine & Environment.NewLine & "FILE value 1 1") Then value = value.Substring(0, index) & Environment.NewLine & value.Substring(index)
             End If
             index = value.IndexOf("FILE readOnly 2 1")
             If index > 0 Then
-                regexPattern &= "(\s|.)*?\s*FILE readOnly\s2\s1\s*(?<ConfigPropertyReadOnlyValues>(.|\s)+?(\r|\n){4})+?"
+                regexPattern &= "(\s|.)*?\s*FILE readOnly\s2\s1\s*(?<ConfigPropertyReadOnlyValues>(.|\s)+?(\r?\n){2})+?"
                 If Not value.Contains(Environment.NewLine & Environment.NewLine & "FILE readOnly 2 1") Then value = value.Substring(0, index) & Environment.NewLine & value.Substring(index)
             End If
             index = value.IndexOf("NVVAL")
             If index > 0 Then
-                regexPattern &= "(\s|.)*?NVVAL\s*(?<NetworkVariableDefaultValues>(.|\s)+?(\r|\n){4})+?"
+                regexPattern &= "(\s|.)*?NVVAL\s*(?<NetworkVariableDefaultValues>(.|\s)+?(\r?\n){2})+?"
                 If Not value.Contains(Environment.NewLine & Environment.NewLine & "NVVAL") Then value = value.Substring(0, index) & Environment.NewLine & value.Substring(index)
             End If
             Return regexPattern

@@ -1,0 +1,40 @@
+Imports Braretix.Network.Data
+Imports Braretix.Network.Data.Lon.Xif
+
+''' <summary>XIF files (028 Lon/Xif): the text written by XifFile is read back with its network variables.</summary>
+Public Class XifFileTests
+
+    <Fact>
+    Public Sub WrittenXifIsReadBackWithItsNetworkVariables()
+        Dim source As New XifFile()
+        source.Name = "device.xif"
+        source.GuidelinesVersion = New Version(3, 4)
+        source.ProgramId = New Lon.ProgramIdInfo("9FFFFF0500000401")
+        source.LonMarkObjects.Add(New LonMarkObject(source, 0, 0) With {.Name = "NodeObject"})
+        source.NetworkVariables.Add(New NetworkVariable(source, "nviRequest 0 0 0 0" & vbLf & "0 1 63 0 0 1 0 1 0 1 0 0 0" & vbLf & """@0|1" & vbLf & "92 * 1"))
+        source.NetworkVariables.Add(New NetworkVariable(source, "nvoStatus 1 0 0 0" & vbLf & "0 1 63 1 0 1 0 1 0 1 0 0 0" & vbLf & """@0|2;status" & vbLf & "93 * 1"))
+        source.NetworkVariables.Add(New NetworkVariable(source, "nvoFree 2 0 0 0" & vbLf & "0 1 63 1 2 1 0 1 0 1 0 0 0" & vbLf & """" & vbLf & "105 * 1"))
+
+        Using folder As New TempFolder()
+            Dim path As String = IO.Path.Combine(folder.Path, "device.xif")
+            source.Save(path, "xif")
+            Dim read As New XifFile(path)
+
+            Assert.Equal("9FFFFF0500000401", read.ProgramId.ToString())
+            Assert.Equal(New String() {"nviRequest", "nvoStatus", "nvoFree"}, read.NetworkVariables.Select(Function(nv) nv.Name).ToArray())
+            Assert.Equal(New Integer() {0, 1, 2}, read.NetworkVariables.Select(Function(nv) nv.Index).ToArray())
+            Assert.Equal(New Integer() {92, 93, 105}, read.NetworkVariables.Select(Function(nv) nv.TypeIndex).ToArray())
+            Assert.Equal(NetworkVariableDirection.Input, read.NetworkVariables(0).Direction)
+            Assert.Equal(NetworkVariableDirection.Output, read.NetworkVariables(1).Direction)
+            Assert.Equal(VariableServiceType.Unacknowledged, read.NetworkVariables(2).ServiceType)
+            Assert.Equal(2, read.NetworkVariables(1).LonMarkMemberNumber)
+            Assert.Equal("status", read.NetworkVariables(1).SelfDocumentation)
+            ' The object's members are linked to it; a variable without "@" belongs to no object.
+            Assert.Equal(2, read.LonMarkObjects(0).NetworkVariables.Count)
+            Assert.Equal(-1, read.NetworkVariables(2).LonMarkObjectNumber)
+            ' Written a second time, the text is the same.
+            Assert.Equal(File.ReadAllText(path), read.GetXifDefinition())
+        End Using
+    End Sub
+
+End Class
