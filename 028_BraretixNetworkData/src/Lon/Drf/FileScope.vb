@@ -56,6 +56,14 @@ Namespace Lon.Drf
         Struct
         Union
         Reference
+        Type
+        TypeSet
+        EnumerationSet
+        UnionSet
+        NVType
+        NVTypeSet
+        SNVTClass
+        SCPTClass
     End Enum
 
     ''' <summary>

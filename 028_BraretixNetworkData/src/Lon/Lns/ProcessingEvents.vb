@@ -42,5 +42,21 @@ Public Enum ProcessingEvents
     ''' A call to report a message to the specific session.
     ''' </summary>
     SessionMessage = 128
+    ''' <summary>
+    ''' A call when the processing of a device type has started.
+    ''' </summary>
+    StartedDeviceType = 256
+    ''' <summary>
+    ''' A call when a device is processed.
+    ''' </summary>
+    ProcessingDevice = 512
+    ''' <summary>
+    ''' A call when the processing of a network starts.
+    ''' </summary>
+    StartNetwork = 1024
+    ''' <summary>
+    ''' Added to an event when the session was cancelled.
+    ''' </summary>
+    Cancel = 4096
 End Enum
 End Namespace

@@ -6,6 +6,8 @@ Namespace Lon.Lns
     ''' </summary>
     Public Class QuestionArgs
 
+        Public Property Title As String
+        Public Property Question As String
         Public Property Message As String
         Public Property Result As QuestionResults = QuestionResults.Null
 
