@@ -67,8 +67,8 @@ Public Class BacnetObjectParametersProperty
         AddNewElement(New StringProperty(Me, "ObjectName", 32))
 
         AddNewElement(New ScalarProperty(Me, "ObjectUnit", ScalarPropertyType.UnsignedInteger8Bits))
-        AddNewElement(New ScalarWithUnitsProperty(Me, "CovPeriod", ScalarPropertyType.UnsignedInteger16Bits, UnitsManager.GetUnit(EngineeringUnits.BACnetTime)))
-        AddNewElement(New ScalarWithUnitsProperty(Me, "CovMinSendTime", ScalarPropertyType.UnsignedInteger16Bits, UnitsManager.GetUnit(EngineeringUnits.BACnetTime)))
+        AddNewElement(New ScalarWithUnitsProperty(Me, "CovPeriod", ScalarPropertyType.UnsignedInteger16Bits, UnitsManager.GetUnit(EngineeringUnits.Seconds)))
+        AddNewElement(New ScalarWithUnitsProperty(Me, "CovMinSendTime", ScalarPropertyType.UnsignedInteger16Bits, UnitsManager.GetUnit(EngineeringUnits.Seconds)))
         AddNewElement(New ScalarWithUnitsProperty(Me, "CovIncrement", ScalarPropertyType.Real32Bits))
         AddNewElement(New ScalarProperty(Me, "ObjectType", ScalarPropertyType.UnsignedInteger8Bits))
         AddNewElement(New BooleanProperty(Me, "Visible"))
@@ -132,7 +132,7 @@ Public Class BacnetObjectParametersProperty
         If ObjectUnit.Value = EngineeringUnits.NoUnits Then
             CovIncrement.SetBaseUnits(Nothing)
         Else
-            CovIncrement.SetBaseUnits(UnitsManager.GetUnit(ObjectUnit.Value))
+            CovIncrement.SetBaseUnits(UnitsManager.GetUnit(CType(ObjectUnit.Value, EngineeringUnits)))
         End If
         CovIncrement.NotifyValueChanged(CovIncrement, Nothing)
     End Sub

@@ -207,7 +207,7 @@ Namespace Configuration.Bacnet.ViewModel
             MyBase.OnReinitializeViewProperties()
         End Sub
 
-        Protected Overrides Sub OnModelResourcePropertyChanged(sender As Object, e As System.ComponentModel.PropertyChangedEventArgs)
+        Protected Overrides Sub OnModelResourcePropertyChanged(sender As Object, e As PropertyChangedEventArgs)
             MyBase.OnModelResourcePropertyChanged(sender, e)
 
             ' A new resource format can change which values apply. Both enum providers are removed
@@ -496,7 +496,7 @@ Namespace Configuration.Bacnet.ViewModel
                         props.Remove(Me.Default)
 
                         props.ForEach(Sub(prop)
-                                          prop.SetBaseUnits(UnitsManager.GetUnit(EngineeringUnits.Milliamps))
+                                          prop.SetBaseUnits(UnitsManager.GetUnit(EngineeringUnits.Milliamperes))
                                       End Sub)
                         props.ForEach(Sub(prop)
                                           prop.AddAttribute(New RangeAttribute(0, 20))
