@@ -37,4 +37,20 @@ Public Class XifFileTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub ArrayDeclarationIsReadAsMembersAndWrittenOnce()
+        Dim source As New XifFile()
+        source.Name = "array.xif"
+        source.GuidelinesVersion = New Version(3, 4)
+        source.ProgramId = New Lon.ProgramIdInfo("9FFFFF0500000402")
+        source.LonMarkObjects.Add(New LonMarkObject(source, 0, 0) With {.Name = "NodeObject"})
+        source.NetworkVariables.Add(New NetworkVariable(source, "nviLevel 3 0 0 2" & vbLf & "0 1 63 0 0 1 0 1 0 1 0 0 0" & vbLf & """@0|4" & vbLf & "81 * 1"))
+
+        Dim read As New XifFile(source.GetXifDefinition(), True)
+
+        Assert.Equal(New String() {"nviLevel[0]", "nviLevel[1]"}, read.NetworkVariables.Select(Function(nv) nv.Name).ToArray())
+        Assert.Equal(New Integer() {3, 4}, read.NetworkVariables.Select(Function(nv) nv.Index).ToArray())
+        Assert.Equal(1, System.Text.RegularExpressions.Regex.Matches(read.GetXifDefinition(), "VAR nviLevel 3 0 0 2").Count)
+    End Sub
+
 End Class
