@@ -130,7 +130,7 @@ Namespace Lon.Xif
                 m_Name = value
                 ' Kept in step with field 1 of the DeviceGeneral header line, so header text
                 ' written later carries the new name.
-                If Not HeaderLines Is Nothing Then HeaderLines(XifHeadLine.DeviceGeneral).Fields(1).Value = value
+                If Not HeaderLines Is Nothing Then HeaderLines(XifHeadLine.FileDescription).Fields(FileDescription.Name).Value = value
             End Set
         End Property
 
@@ -145,7 +145,7 @@ Namespace Lon.Xif
                 ' Parsed on first read from DeviceGeneral field 0 with the colons removed, then
                 ' cached. Later edits to that header field do not reach the cached value.
                 If (m_ProgramId Is Nothing) Then _
-                    m_ProgramId = New ProgramIdInfo(HeaderLines(XifHeadLine.DeviceGeneral).Fields(0).Value.replace(":", ""))
+                    m_ProgramId = New ProgramIdInfo(HeaderLines(XifHeadLine.ProgramID).Fields(0).Value.replace(":", ""))
                 Return m_ProgramId
             End Get
             Set(value As ProgramIdInfo)
@@ -153,7 +153,7 @@ Namespace Lon.Xif
                 ' Writes back to the header only when both the value and HeaderLines exist.
                 ' Setting Nothing clears the cache, so the next read parses the header again.
                 If Not value Is Nothing AndAlso Not HeaderLines Is Nothing Then _
-                    HeaderLines(XifHeadLine.DeviceGeneral).Fields(0).Value = value.ToString(FileScope.ManufacturerDeviceClassSubclassAndModel)
+                    HeaderLines(XifHeadLine.ProgramID).Fields(0).Value = value.ToString(FileScope.ManufacturerDeviceClassSubclassAndModel)
             End Set
         End Property
 
@@ -328,6 +328,34 @@ Namespace Lon.Xif
             Return value.Replace(ControlChars.Cr, "").Replace(ControlChars.Lf, Environment.NewLine)
         End Function
 
+        ''' <summary>
+        ''' Parses the whole text: the header lines, then the sections matched by the pattern of
+        ''' GetRegularExpressionPattern. Default values are set and entities linked last.
+        ''' </summary>
+        Private Sub InitializeXif(value As String)
+            value = RemoveCommentLines(value)
+            ReadHeader(value)
+            Dim m As Match = Regex.Match(value, GetRegularExpressionPattern(value))
+            If Not m.Success Then Throw New InvalidXifFormatException("The text is not a valid xif definition.")
+
+            If m.Groups("FileName").Success Then Me.Name = m.Groups("FileName").Value
+            If m.Groups("Version").Success Then Me.Version = m.Groups("Version").Value
+            Me.ProgramId = New ProgramIdInfo(m.Groups("ProgramId").Value.Replace(":", ""))
+            If m.Groups("LonMarkObjects").Success Then AddLonMarkObjects(m.Groups("LonMarkObjects").Value.Trim())
+            If m.Groups("Tags").Success Then
+                For Each tag As String In Regex.Split(m.Groups("Tags").Value.Trim(), "(?:^|\s)TAG\s")
+                    If Not String.IsNullOrEmpty(tag.Trim()) Then MessageTags.Add(New MessageTag(tag, MessageTags.Count))
+                Next
+            End If
+            If m.Groups("NetworkVariables").Success Then AddNetworkVariables(m.Groups("NetworkVariables").Value)
+            AddConfigProperties(m.Groups("ConfigProperties").Value)
+            AddConfigurationPropertyDefaultValues(m.Groups("ConfigPropertyDefaultValues").Value.Trim())
+            AddConfigurationPropertyReadOnlyValues(m.Groups("ConfigPropertyReadOnlyValues").Value.Trim())
+            If m.Groups("NetworkVariableDefaultValues").Success Then AddNetworkVariableDefaultValues(m.Groups("NetworkVariableDefaultValues").Value.Trim())
+            SetRawValues()
+            Link()
+        End Sub
+
         Private Sub ReadHeader(value As String)
             ' Environment.NewLine is narrowed to its first character here, so the pieces can keep
             ' the other line-break character at their start, and the Trim below removes it. The
@@ -391,47 +419,47 @@ Namespace Lon.Xif
         ''' Builds one pattern in which a named group is added only when its section marker occurs
         ''' in the text, so a file without that section still matches. Groups appear in file order:
         ''' name and version, run date, program id, objects, tags, variables, template, values,
-        ''' read-only values, NVVAL. Each section group ends at "(\r|\n){4}", that is, two line
+        ''' read-only values, NVVAL. Each section group ends at "(\r?\n){2}", that is, two line
         ''' breaks in a row.
         ''' </summary>
         Private Function GetRegularExpressionPattern(ByRef value As String) As String
             Dim regexPattern As String = "^.*"
             Dim index As Integer
             If value.IndexOf("File: ") >= 0 Then regexPattern &= "File: (?<FileName>(.+?)\.(xif|XIF|Xif))+?"
-            If value.IndexOf(" Version ") > 0 Then regexPattern &= ".*?(Xif|XIF|xif) Version\s*?(?<Version>\d*\.\d+)(.|\s)*?(\r|\n){2}"
-            If value.IndexOf(" Run on ") > 0 Then regexPattern &= "(\s|.)*?Run\s*on\s*?(?<Date>(\w{3})\s*(?<Month>\w{3})\s*(?<Day>\d*)\s*(?<Hour>\d{1,2}):(?<Minute>\d{1,2}):(?<Second>\d{1,2})\s*(?<TimeZone>[A-Za-z]+)?\s*(?<Year>\d{4}))(.|\s)*?(\r|\n){2}"
-            regexPattern &= "(\s|.)*?(?<ProgramId>(([a-fA-F0-9]{2}:){7})[a-fA-F0-9]{2})(.|\s)*?(\r|\n){2}"
+            If value.IndexOf(" Version ") > 0 Then regexPattern &= ".*?(Xif|XIF|xif) Version\s*?(?<Version>\d*\.\d+)(.|\s)*?(\r?\n)"
+            If value.IndexOf(" Run on ") > 0 Then regexPattern &= "(\s|.)*?Run\s*on\s*?(?<Date>(\w{3})\s*(?<Month>\w{3})\s*(?<Day>\d*)\s*(?<Hour>\d{1,2}):(?<Minute>\d{1,2}):(?<Second>\d{1,2})\s*(?<TimeZone>[A-Za-z]+)?\s*(?<Year>\d{4}))(.|\s)*?(\r?\n)"
+            regexPattern &= "(\s|.)*?(?<ProgramId>(([a-fA-F0-9]{2}:){7})[a-fA-F0-9]{2})(.|\s)*?(\r?\n)"
             ' A header "*" line followed directly by another "*" line means there is no object
             ' section, and the objects group is left out.
-            If value.IndexOf("*" & Environment.NewLine & "*") <= 0 Then regexPattern &= "(\s|.)*?\*(\s|\n|\r)*(?<LonMarkObjects>(.|\s)+?(\r|\n){4})+?"
+            If value.IndexOf("*" & Environment.NewLine & "*") <= 0 Then regexPattern &= "(\s|.)*?\*(\s|\n|\r|\*)*(?<LonMarkObjects>(.|\s)+?(\r?\n){2})+?"
             index = value.IndexOf(Environment.NewLine & "TAG ")
             If index > 0 Then
-                regexPattern &= "(\s|.)*?(?<Tags>\s*TAG(.|\s)+?(\r|\n){4})+?"
+                regexPattern &= "(\s|.)*?(?<Tags>\s*TAG(.|\s)+?(\r?\n){2})+?"
                 index = value.IndexOf(Environment.NewLine & "VAR ")
                 ' value is ByRef. An extra line break is inserted before the marker so the
                 ' previous section ends with the blank line its group needs.
                 If index > 0 Then value = value.Substring(0, index) & Environment.NewLine & value.Substring(index)
             End If
             index = value.IndexOf(Environment.NewLine & "VAR ")
-            If index > 0 Then regexPattern &= "(\s|.)*?(?<NetworkVariables>\s*VAR(.|\s)+?(\r|\n){4})+?"
+            If index > 0 Then regexPattern &= "(\s|.)*?(?<NetworkVariables>\s*VAR(.|\s)+?(\r?\n){2})+?"
             index = value.IndexOf("FILE template 0 2")
             If index > 0 Then
-                regexPattern &= "(\s|.)*?(?<ConfigProperties>\s*FILE template 0 2(.|\s)+?(\r|\n){4})+?"
+                regexPattern &= "(\s|.)*?(?<ConfigProperties>\s*FILE template 0 2(.|\s)+?(\r?\n){2})+?"
                 If Not value.Contains(Environment.NewLine & Environment.NewLine & "FILE template 0 2") Then value = value.Substring(0, index) & Environment.NewLine & value.Substring(index)
             End If
             index = value.IndexOf("FILE value 1 1")
             If index > 0 Then
-                regexPattern &= "(\s|.)*?\s*FILE value\s1\s1\s*(?<ConfigPropertyDefaultValues>(.|\s)+?(\r|\n){4})+?"
+                regexPattern &= "(\s|.)*?\s*FILE value\s1\s1\s*(?<ConfigPropertyDefaultValues>(.|\s)+?(\r?\n){2})+?"
                 If Not value.Contains(Environment.NewLine & Environment.NewLine & "FILE value 1 1") Then value = value.Substring(0, index) & Environment.NewLine & value.Substring(index)
             End If
             index = value.IndexOf("FILE readOnly 2 1")
             If index > 0 Then
-                regexPattern &= "(\s|.)*?\s*FILE readOnly\s2\s1\s*(?<ConfigPropertyReadOnlyValues>(.|\s)+?(\r|\n){4})+?"
+                regexPattern &= "(\s|.)*?\s*FILE readOnly\s2\s1\s*(?<ConfigPropertyReadOnlyValues>(.|\s)+?(\r?\n){2})+?"
                 If Not value.Contains(Environment.NewLine & Environment.NewLine & "FILE readOnly 2 1") Then value = value.Substring(0, index) & Environment.NewLine & value.Substring(index)
             End If
             index = value.IndexOf("NVVAL")
             If index > 0 Then
-                regexPattern &= "(\s|.)*?NVVAL\s*(?<NetworkVariableDefaultValues>(.|\s)+?(\r|\n){4})+?"
+                regexPattern &= "(\s|.)*?NVVAL\s*(?<NetworkVariableDefaultValues>(.|\s)+?(\r?\n){2})+?"
                 If Not value.Contains(Environment.NewLine & Environment.NewLine & "NVVAL") Then value = value.Substring(0, index) & Environment.NewLine & value.Substring(index)
             End If
             Return regexPattern
