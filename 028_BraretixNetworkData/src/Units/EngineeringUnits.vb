@@ -12,6 +12,7 @@ Namespace Units
         Volts = 5
         Joules = 16
         KilowattHours = 19
+        EnthalpyBtuLb = 24
         GramsOfWaterPerKilogramDryAir = 28
         PercentRelativeHumidity = 29
         Millimeters = 30
@@ -57,8 +58,10 @@ Namespace Units
         Percent = 98
         DeltaDegreesFahrenheit = 120
         DeltaDegreesKelvin = 121
+        Millibar = 134
         Milliseconds = 159
         KilogramsPerCubicMeter = 186
+        PoundsMassPerCubicFoot = 50000
 
         ' Names other parts use for the same units (a temperature difference in °C equals one in K).
         Millisecond = 159
