@@ -82,7 +82,9 @@ Partial Public Class BacnetDevice
 	''' database directory (its handle).
 	''' </summary>
 	Private Sub InitializeCollections()
-		Me.m_Objects = New GenericNetworkObjectCollection(Of StandardBacnetObject)(Me, "Objects", New BacnetObjectsCollectionLoader())
+		Me.m_Objects = New GenericNetworkObjectCollection(Of StandardBacnetObject)(Me, "Objects", New BacnetObjectsCollectionLoader() With {.SkipDeviceObject = True})
+		' The device object is there from the start: the loader reads the object list through it.
+		Me.m_Objects.FastAdd(New DeviceObject(Me, New ObjectIdentifier(ObjectType.Device, Me.m_DeviceInstance)))
 		Me.AddSubObjectCollection(Me.m_Objects)
 
 		Me.m_DatabaseFiles = New GenericNetworkObjectCollection(Of DatabaseFile)(Me, "Files", New BacnetDatabaseFilesCollectionLoader(Me.Handle))

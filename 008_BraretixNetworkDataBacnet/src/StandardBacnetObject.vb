@@ -30,14 +30,14 @@ Public MustInherit Class StandardBacnetObject
     ''' finds it.
     ''' </summary>
     <PropertyIdentifier(PropertyIdentifier.ObjectName), AsnTagNumber(77), ReadOnce()> _
-    Private ObjectName As GenericBacnetProperty(Of String)
+    Protected ObjectName As GenericBacnetProperty(Of String)
 
     ''' <summary>
     ''' Object_Identifier. Holds the identifier given at construction; changing it (a new device
     ''' instance) changes the identifier the object is read and written under.
     ''' </summary>
     <PropertyIdentifier(PropertyIdentifier.ObjectIdentifier), AsnTagNumber(75), ReadOnce()> _
-    Private m_ObjectIdentifierProperty As GenericBacnetProperty(Of ObjectIdentifier)
+    Protected m_ObjectIdentifierProperty As GenericBacnetProperty(Of ObjectIdentifier)
 
 #End Region
 
@@ -133,6 +133,16 @@ Public MustInherit Class StandardBacnetObject
     End Property
 
     ''' <summary>
+    ''' ReadOnlyProperty(True) marks a property read-only on the protocol side only (it is never
+    ''' written to the device); code still sets it locally, so no validator stops the setters.
+    ''' </summary>
+    Public Overrides ReadOnly Property PropertyValidatorsEnabled As Boolean
+        Get
+            Return False
+        End Get
+    End Property
+
+    ''' <summary>
     ''' Whether the object sends change-of-value notifications. False unless a derived object says
     ''' otherwise.
     ''' </summary>
@@ -163,7 +173,10 @@ Public MustInherit Class StandardBacnetObject
         Dim service As IBacnetService = TryCast(m_Owner, IBacnetService)
         If service Is Nothing Then Exit Sub
 
-        service.WriteObjectProperty(Me.ObjectIdentifier, prop.PropertyIdentifier, prop.Value, -1, -1, prop.NetworkTimeOut)
+        ' A property with units gives its value as a Double; it is written as the property's own type (REAL for a Single).
+        Dim value As Object = prop.Value
+        If TypeOf prop Is IPropertyWithUnits Then value = Convert.ChangeType(value, prop.ValueType, Globalization.CultureInfo.InvariantCulture)
+        service.WriteObjectProperty(Me.ObjectIdentifier, prop.PropertyIdentifier, value, -1, -1, prop.NetworkTimeOut)
     End Sub
 
     ''' <summary>

@@ -159,31 +159,40 @@ Namespace Asn
         End Function
 
         ''' <summary>
-        ''' Gives the value read for a property. A whole property whose identifier maps to a
-        ''' constructed type (AsnMapToComplexType) is decoded again from the source bytes as that
-        ''' type; any other value is returned as the AnyValue decoded it.
+        ''' Gives the value read for a property. The value is decoded again from the source bytes as
+        ''' the type the reference asks for (CustomTypeForDecoding), else, for a whole property, as
+        ''' the constructed type its identifier maps to (AsnMapToComplexType) or the value type of
+        ''' its primitive mapping (a bit string of a flags enum); any other value is returned as the
+        ''' AnyValue decoded it.
         ''' </summary>
         Public Shared Function DecodeAnyValue(ByVal reference As ObjectPropertyReference, ByVal value As AnyValue) As Object
             If value Is Nothing Then
                 Return Nothing
             End If
 
+            Dim decodeType As Type = reference.CustomTypeForDecoding
+
             ' An array index reads one element (or the count at index 0), not the whole property.
             Dim field As FieldInfo = GetType(PropertyIdentifier).GetField(reference.PropertyIdentifier.ToString())
-            If reference.PropertyArrayIndex = -1 AndAlso field IsNot Nothing AndAlso value.SourceBytes IsNot Nothing Then
+            If decodeType Is Nothing AndAlso reference.PropertyArrayIndex = -1 AndAlso field IsNot Nothing Then
                 Dim attributes() As Object = field.GetCustomAttributes(GetType(AsnMapToComplexTypeAttribute), False)
-
                 If attributes.Length > 0 Then
-                    Dim complexType As Type = CType(attributes(0), AsnMapToComplexTypeAttribute).ComplexType
-                    Dim decoded As Object = AsnDecoder.Decode(complexType, value.SourceBytes)
-
-                    ' A list comes back as the list, not as its wrapper.
-                    If complexType.IsGenericType AndAlso complexType.GetGenericTypeDefinition() Is GetType(SequenceOfWrapper(Of )) Then
-                        Return decoded.Objects
-                    End If
-
-                    Return decoded
+                    decodeType = CType(attributes(0), AsnMapToComplexTypeAttribute).ComplexType
+                Else
+                    attributes = field.GetCustomAttributes(GetType(AsnMapToPrimitiveAttribute), False)
+                    If attributes.Length > 0 Then decodeType = CType(attributes(0), AsnMapToPrimitiveAttribute).ValueType
                 End If
+            End If
+
+            If decodeType IsNot Nothing AndAlso value.SourceBytes IsNot Nothing Then
+                Dim decoded As Object = AsnDecoder.Decode(decodeType, value.SourceBytes)
+
+                ' A list comes back as the list, not as its wrapper.
+                If decodeType.IsGenericType AndAlso decodeType.GetGenericTypeDefinition() Is GetType(SequenceOfWrapper(Of )) Then
+                    Return decoded.Objects
+                End If
+
+                Return decoded
             End If
 
             Return value.Value

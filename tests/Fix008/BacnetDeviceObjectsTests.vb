@@ -1,0 +1,69 @@
+Imports System.Net
+Imports System.Net.Sockets
+Imports Braretix.Network.Data.Bacnet
+
+''' <summary>
+''' A BACnet device's objects read over BCP from the BCP stand-in (stubs/BcpServer) serving its sample station
+''' (BcpStandIn.xml): AHU1 (instance 1001, no segmentation, ReadPropertyMultiple) lists a device, an analog
+''' input, a file and a program object.
+''' </summary>
+Public Class BacnetDeviceObjectsTests
+    Implements IDisposable
+
+    Private ReadOnly m_StandIn As Process
+    Private ReadOnly m_Server As New BacnetObjectServer()
+
+    Public Sub New()
+        Dim listener As New TcpListener(IPAddress.Loopback, 0)
+        listener.Start()
+        Dim port As Integer = CType(listener.LocalEndpoint, IPEndPoint).Port
+        listener.Stop()
+
+        Dim exe As String = Path.GetFullPath(Path.Combine(ProgramRun.Beside(""), "..", "..", "..", "stubs", "BcpServer", "bin", "Debug", "BcpServer.exe"))
+        Dim info As New ProcessStartInfo("mono", """" & exe & """ --port " & port) With {.UseShellExecute = False, .RedirectStandardOutput = True}
+        m_StandIn = Process.Start(info)
+        m_StandIn.StandardOutput.ReadLine()
+
+        m_Server.AutoLoadNetworkTree = True
+        Try
+            m_Server.Open(New IPEndPoint(IPAddress.Loopback, port), "admin", "admin")
+        Catch
+            Dispose()
+            Throw
+        End Try
+    End Sub
+
+    Private ReadOnly Property Ahu1 As BacnetDevice
+        Get
+            Return DirectCast(m_Server.Networks("BACnet").DeviceFolders("Floor 1").Devices("AHU1"), BacnetDevice)
+        End Get
+    End Property
+
+    <Fact>
+    Public Sub DeviceObjectsLoadFromTheObjectListAndAreRead()
+        Dim device = Ahu1
+
+        Assert.Equal({"Device:1001", "AnalogInput:1", "File:1", "Program:1"},
+                     device.Objects.Select(Function(o) o.ObjectType.ToString() & ":" & o.ObjectIdentifier.InstanceId).ToArray())
+        Assert.Equal("LOG", device.GetObject(New ObjectIdentifier(ObjectType.File, 1)).Name)
+        Assert.Equal(21.5F, device.GetObject(Of AnalogInput)(1).PresentValue)
+    End Sub
+
+    <Fact>
+    Public Sub PresentValueWithUnitsIsWrittenAsReal()
+        Dim input = Ahu1.GetObject(Of AnalogInput)(1)
+        input.PresentValue = 23.5F
+        input.PresentValueProperty.Save()
+
+        Dim back = Ahu1.ReadObjectProperty(input.ObjectIdentifier, PropertyIdentifier.PresentValue, GetType(Single))
+        Assert.IsType(Of Single)(back)
+        Assert.Equal(23.5F, back)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        m_Server.Dispose()
+        m_StandIn.Kill()
+        m_StandIn.Dispose()
+    End Sub
+
+End Class
