@@ -557,7 +557,7 @@ Namespace CodeLibrary
         ' With overrideConfiguration, the whole block configuration is captured. Otherwise, only
         ' the full resource names are captured. The first state recorded for a target block is
         ' kept.
-        m_TargetBlockStates.Add(targetBlock, New BlockState(sourceBlock, If(overrideConfiguration, BlockStateOptions.IncludeAllBlockConfiguration, BlockStateOptions.IncludeFullResourcesNames)))
+        m_TargetBlockStates.Add(targetBlock, New BlockState(sourceBlock, If(overrideConfiguration, BlockStateOptions.All, BlockStateOptions.Resource)))
         m_SourceTargetBlockMapping(sourceBlock) = targetBlock
         Dim gcb As CompositeBlock = TryCast(sourceBlock, CompositeBlock)
         If gcb IsNot Nothing AndAlso gcb.UserCustomizable Then

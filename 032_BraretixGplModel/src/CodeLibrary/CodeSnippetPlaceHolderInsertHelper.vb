@@ -340,7 +340,7 @@ Namespace CodeLibrary
             Dim restoreHelper As New ProjectBindingRestorationHelper(project)
             Dim options As New BindingCreationOptions()
             options.ForceBinding = True
-            options.UpdateDirection = BindingUpdateDirection.[ReadWrite]
+            options.UpdateDirection = BindingUpdateDirection.SourceFromTarget Or BindingUpdateDirection.TargetFromSource
             For Each bindingString As String In m_PlaceHolder.BindingStrings
                 Try
                     Dim parameters As ParameterInfoCollection = BindingStringFormatter.ScanBindingParameters(bindingString)
@@ -761,7 +761,7 @@ Namespace CodeLibrary
                 If index > -1 Then
                     ' Checked before CreateInactiveResource so an existing resource can be told
                     ' apart from one created by this call.
-                    Dim creationResult As ResourceInfo = project.ResourceManager.GetResourceInfo(limitedProp.ResourceType, index, True)
+                    Dim creationResult As ResourceUsageInfo = project.ResourceManager.GetResourceInfo(limitedProp.ResourceType, index, True)
                     Dim resourceWasMissing As Boolean = creationResult Is Nothing
 
                     projectResource = DirectCast(project.ResourceManager.CreateInactiveResource(limitedProp.ResourceType, index), ConfigurableResource)

@@ -534,7 +534,7 @@ Namespace Compilation.Bacnet
 
       ' For an output, when a MoveStack was just emitted, the conversion is inserted ahead of it
       ' rather than appended after it.
-      If isOutput AndAlso Output.LastCodeInstruction.Code = BacnetInstructionCode.MoveStack Then
+      If isOutput AndAlso Output.LastCodeInstruction.Code = BacnetInstructionCode.Move Then
         Output.CodeInstructions.Insert(Output.CodeInstructions.Count - 1, instruction)
       Else
         Output.AddCodeInstruction(instruction)

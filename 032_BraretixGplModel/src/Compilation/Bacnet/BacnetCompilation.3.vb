@@ -193,7 +193,7 @@ Namespace Compilation.Bacnet
                 ' Real32 and Real64 share one pair of property identifiers, 175 to write and 176
                 ' to read. Every other data type uses 173 to write and 174 to read.
                 Select Case dataType
-                    Case Configuration.Common.GenericExtensionRegisterDataType.Real32, Configuration.Common.GenericExtensionRegisterDataType.Real64
+                    Case Configuration.Common.GenericExtensionRegisterDataType.Float
                         'Push index of the element to write.
                         m_Compiler.Output.AddCodeInstruction(New BacnetInstruction(BacnetInstructionCode.PushData, $"Push {index} to specify the index of the element to read.", New InstructionParameter() {New BacnetDataParameter(index)}))
                         'Write the value.
@@ -209,7 +209,7 @@ Namespace Compilation.Bacnet
                 ' This makes the same data-type split as the write path, but with PushDevice
                 ' instead of PopDevice and the read identifiers.
                 Select Case dataType
-                    Case Configuration.Common.GenericExtensionRegisterDataType.Real32, Configuration.Common.GenericExtensionRegisterDataType.Real64
+                    Case Configuration.Common.GenericExtensionRegisterDataType.Float
                         'Push index of the element to read.
                         m_Compiler.Output.AddCodeInstruction(New BacnetInstruction(BacnetInstructionCode.PushData, $"Push {index} to specify the index of the element to read.", New InstructionParameter() {New BacnetDataParameter(index)}))
                         'Read the value.

@@ -88,7 +88,7 @@ Namespace Compilation.ShortStack
 
                 Select Case True
 
-                    Case port Is block.TrimOutput
+                    Case port Is block.ClrPulse
 
                         m_Compiler.Output.AddCodeInstruction(New ShortStackInstruction(ShortStackInstructionCode.PushData, "Push " & block.Index & " to specify the index of the element to read.", New ShortStackDataParameter(block.Index)))
                         ' The write uses the same property literal, 12, that the Out port reads.

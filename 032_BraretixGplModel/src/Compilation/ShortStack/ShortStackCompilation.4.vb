@@ -94,7 +94,7 @@ Namespace Compilation.ShortStack
     Private Sub GenerateGenericExtension(compiler As StackBasedCodeCompiler, node As CompilationNode, generationMode As InstructionGenerationMode, port As Shapes.Blocks.IPort)
 
       'find out the register
-      Dim registerResource As Configuration.ShortStack.ShortStackGenericExtensionRegisterResource = CType(CType(node.Block, Shapes.Blocks.ShortStack.ShortStackGenericExtension).IndexProperty.Resource, Configuration.ShortStack.ShortStackGenericExtensionResource).GetRegisterResourceByName(port.Name, If(generationMode = InstructionGenerationMode.WriteValue, Configuration.Common.GenericExtensionRegisterDirection.Write, Configuration.Common.GenericExtensionRegisterDirection.Read))
+      Dim registerResource As Configuration.ShortStack.ShortStackGenericExtensionRegisterResource = CType(CType(node.Block, Shapes.Blocks.ShortStack.ShortStackGenericExtension).IndexProperty.Resource, Configuration.ShortStack.ShortStackGenericExtensionResource).GetRegisterResourceByName(port.Name, If(generationMode = InstructionGenerationMode.WriteValue, Configuration.Common.GenericExtensionRegisterDirection.Input, Configuration.Common.GenericExtensionRegisterDirection.Output))
       Dim portIndex As Integer = registerResource.GetPortRegisterIndex(port.Name)
 
       If generationMode = InstructionGenerationMode.WriteValue Then
@@ -102,7 +102,7 @@ Namespace Compilation.ShortStack
         Select Case registerResource.DataType
           ' Real and UnsignedInteger share the numeric instruction. Every other data type,
           ' including any added later, takes the string instruction in Case Else.
-          Case Configuration.Common.GenericExtensionRegisterDataType.Real, Configuration.Common.GenericExtensionRegisterDataType.UnsignedInteger
+          Case Configuration.Common.GenericExtensionRegisterDataType.Float, Configuration.Common.GenericExtensionRegisterDataType.UInteger
             'C-Text Instruction: SetReal Float16, Real, 0xAF
             m_Compiler.Output.AddCodeInstruction(New ShortStackInstruction(ShortStackInstructionCode.PushData, $"Push {portIndex} to specify the index of the element to read.", New ShortStackDataParameter(portIndex)))
             m_Compiler.Output.AddCodeInstruction(New ShortStackInstruction(ShortStackInstructionCode.PopDevice, $"Write the register {port.Name}", New LiteralParameter(&HAF, 1)))
@@ -114,7 +114,7 @@ Namespace Compilation.ShortStack
       Else
         'we are reading a value from the register so
         Select Case registerResource.DataType
-          Case Configuration.Common.GenericExtensionRegisterDataType.Real, Configuration.Common.GenericExtensionRegisterDataType.UnsignedInteger
+          Case Configuration.Common.GenericExtensionRegisterDataType.Float, Configuration.Common.GenericExtensionRegisterDataType.UInteger
             'C-Text Instruction:  PopReal Float16,Real, 0xB0
             m_Compiler.Output.AddCodeInstruction(New ShortStackInstruction(ShortStackInstructionCode.PushData, $"Push {portIndex} to specify the index of the element to read.", New ShortStackDataParameter(portIndex)))
             m_Compiler.Output.AddCodeInstruction(New ShortStackInstruction(ShortStackInstructionCode.PushDevice, $"Read the register {port.Name}", New LiteralParameter(&HB0, 1)))

@@ -35,7 +35,7 @@ Namespace Compilation.ShortStack
 
 			' Only the output port in ReadValue mode emits code; other ports and modes emit
 			' nothing.
-			If generationMode = InstructionGenerationMode.ReadValue AndAlso port Is reader.OutputOutput Then
+			If generationMode = InstructionGenerationMode.ReadValue AndAlso port Is reader.OutOutput Then
 				' PUSH_DEVICE 0xFF
 				m_Compiler.Output.AddCodeInstruction(
 					New ShortStackInstruction(

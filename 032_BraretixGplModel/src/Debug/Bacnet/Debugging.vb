@@ -39,7 +39,7 @@ Namespace Debug.Bacnet
         Private m_Paused As Boolean
         Private m_StartDebugFailCount As Integer
         Private m_ReadFileThread As Threading.Thread
-        Private m_LastDebugPointReceivedDate As DateTime
+        Private m_LastDebugPointReceivedDate As Date
         Private m_CurrentNumberOfLoopsWithoutDebug As Integer
 
         Private m_DebugRefreshTime As Double = 1

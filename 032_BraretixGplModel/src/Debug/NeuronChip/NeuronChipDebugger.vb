@@ -282,7 +282,7 @@ Namespace Debug.NeuronChip
             m_KeepAliveTimer.Stop()
 
             Try
-                Dim message As New ExplicitMessage(ExplicitMessageType.ClearNetworkVariables, _
+                Dim message As New ExplicitMessage(ExplicitMessageType.Write, _
                                                    DebugMessageCode, New Byte() {StartDebugCode})
                 m_Device.SendMessage(message, 3, 50)
 
@@ -312,7 +312,7 @@ Namespace Debug.NeuronChip
 
         Private Sub SendStopDebugMessage()
             Try
-                Dim message As New ExplicitMessage(ExplicitMessageType.ClearNetworkVariables, _
+                Dim message As New ExplicitMessage(ExplicitMessageType.Write, _
                                                    DebugMessageCode, New Byte() {StopDebugCode})
                 m_Device.SendMessage(message, 3, 50)
             Catch ex As Exception

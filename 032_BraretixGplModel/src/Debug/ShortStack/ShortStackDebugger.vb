@@ -352,7 +352,7 @@ Namespace Debug.ShortStack
                 payload(0) = StartDebugCode
                 ' The configured refresh interval is written as a big-endian Single.
                 BinaryConverter.PutBytes(Me.MinimumRefreshInterval, payload, 1, Endianness.BigEndian)
-                Dim msgStartDebug As New ExplicitMessage(ExplicitMessageType.Set, _
+                Dim msgStartDebug As New ExplicitMessage(ExplicitMessageType.Write, _
                                                          ExplicitMessageCode.DebugService, _
                                                          payload)
 
@@ -391,7 +391,7 @@ Namespace Debug.ShortStack
                 Dim payload As Byte() = New Byte(2) {}
 
                 payload(0) = 0
-                Dim msgStopDebug As New ExplicitMessage(ExplicitMessageType.Set, _
+                Dim msgStopDebug As New ExplicitMessage(ExplicitMessageType.Write, _
                                                          ExplicitMessageCode.DebugService, _
                                                          payload)
 

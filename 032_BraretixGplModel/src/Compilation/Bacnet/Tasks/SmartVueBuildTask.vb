@@ -67,7 +67,7 @@ Namespace Compilation.Bacnet.Tasks
         ''' <remarks></remarks>
         Private Sub GenerateSmartVueRegisterBindings(masterDocument As IDrawingDocument, moduleIndex As Integer, sceneManager As Configuration.Common.SmartVueSceneManager, bindings As List(Of Configuration.Bacnet.SmartVueBindingInfo))
             'Create the binding blocks for every SmartVueRegister->Object
-            For Each info In bindings
+            For Each info As Configuration.Bacnet.SmartVueBindingInfo In bindings
                 ' Entries not bound to a BACnet object produce no block.
                 If info.IsBoundToBacnetObject() Then
 
