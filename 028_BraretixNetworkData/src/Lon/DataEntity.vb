@@ -64,6 +64,19 @@ Namespace Lon
             Return Me.RootFieldNode.GetNodeFromPath(path)
         End Function
 
+        ''' <summary>
+        ''' Gets the field node at memberPath (fields joined by '.', array elements as 1-based
+        ''' [n]) in the data object that entityQuery finds from owner; an empty query takes owner
+        ''' itself and an empty member path the root field node. Nothing when nothing matches.
+        ''' </summary>
+        Public Shared Function GetTreeNodeBase(ByVal owner As Object, ByVal entityQuery As String, ByVal memberPath As String) As Drf.TreeNodeBase
+            Dim entity = TryCast(If(String.IsNullOrEmpty(entityQuery), owner, Braretix.Shared.Tools.ObjectTools.GetObjectFromQuery(owner, entityQuery, False)), ILonDataObject)
+            If entity Is Nothing OrElse entity.RootFieldNode Is Nothing Then Return Nothing
+            If String.IsNullOrEmpty(memberPath) Then Return entity.RootFieldNode
+            ' GetNodeFromPath counts array elements from 0.
+            Return entity.RootFieldNode.GetNodeFromPath(System.Text.RegularExpressions.Regex.Replace(memberPath, "\[(\d+)\]", Function(m) "[" & (CInt(m.Groups(1).Value) - 1) & "]"))
+        End Function
+
 #End Region
 
 #Region " METHODS "

@@ -23,7 +23,7 @@ Namespace Lon
         ''' using unsolicited requests, setting this parameter to true will force
         ''' to read the value from the device.
         ''' </param>
-        Sub Refresh(forceReadFromDevice As Boolean)
+        Overloads Sub Refresh(forceReadFromDevice As Boolean)
 #End Region
     End Interface
 End Namespace

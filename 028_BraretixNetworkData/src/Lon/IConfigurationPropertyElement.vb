@@ -50,7 +50,7 @@ Namespace Lon
         ''' <param name="forceReadFromDevice">Forces a re-read of the property element from the device.
         ''' This can be required for devices that support unsolicited-node-resp.
         ''' </param>
-        Sub Refresh(forceReadFromDevice As Boolean)
+        Overloads Sub Refresh(forceReadFromDevice As Boolean)
 #End Region
 
     End Interface

@@ -16,6 +16,10 @@ Namespace Lon
         ''' Gets the state of the device.
         ''' </summary>
         ReadOnly Property State As DeviceState
+        ''' <summary>
+        ''' Gets the LonMark objects of the device.
+        ''' </summary>
+        ReadOnly Property LonMarkObjects As GenericNetworkObjectCollection(Of ILonMarkObject)
 #End Region
 
 #Region "Events"

@@ -20,6 +20,10 @@ Namespace Lon
         ''' Gets the LonMark object that holds the variable.
         ''' </summary>
         ReadOnly Property LonMarkObject As ILonMarkObject
+        ''' <summary>
+        ''' Gets whether the variable is bound to other network variables.
+        ''' </summary>
+        ReadOnly Property IsBound As Boolean
 #End Region
 
 #Region "Methods"

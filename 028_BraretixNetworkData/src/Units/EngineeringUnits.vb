@@ -57,6 +57,7 @@ Namespace Units
         Percent = 98
         DeltaDegreesFahrenheit = 120
         DeltaDegreesKelvin = 121
+        HundredthsSeconds = 158
         Milliseconds = 159
         KilogramsPerCubicMeter = 186
 

@@ -144,7 +144,7 @@ Public Class DrfFileInfoProperty
 
     End Get
     Set(value As ProgramIdInfo)
-      Dim temp As String = value.ToString(Drf.FileScope.NetworkInterface, False)
+      Dim temp As String = value.ToString(Drf.FileScope.Product, False)
       ' The first digit is cleared so the pair written to PidByte0 fits its 4-bit field.
       temp = "0" + temp.Substring(1)
 

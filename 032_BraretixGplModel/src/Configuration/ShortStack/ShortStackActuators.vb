@@ -250,7 +250,7 @@ Namespace Configuration.ShortStack
 			Dim lonService As ILonService = DevicePlatform.Device.GetService(Of ILonService)()
 
 			Dim controlVariable As INetworkVariable = CType(lonService.LonMarkObjects(LmoName).GetObjectFromQuery("NetworkVariables:ProgrammaticName=" & ControlNetworkVariableName, False), INetworkVariable)
-			CType(controlVariable, ILonDataObject).ChangeFormat(New TypeFormatInfo("SNVT_lev_percent", FileScope.UserScope, lonService.ProgramId))
+			CType(controlVariable, ILonDataObject).ChangeFormat(New TypeFormatInfo("SNVT_lev_percent", FileScope.First, lonService.ProgramId))
 			Return controlVariable
 		End Function
 
@@ -258,7 +258,7 @@ Namespace Configuration.ShortStack
 			Dim lonService As ILonService = DevicePlatform.Device.GetService(Of ILonService)()
 
 			Dim commandVariable As INetworkVariable = CType(lonService.LonMarkObjects(LmoName).GetObjectFromQuery("NetworkVariables:ProgrammaticName=" & CommandNetworkVariableName, False), INetworkVariable)
-			CType(commandVariable, ILonDataObject).ChangeFormat(New TypeFormatInfo("SNVT_lev_percent", FileScope.UserScope, lonService.ProgramId))
+			CType(commandVariable, ILonDataObject).ChangeFormat(New TypeFormatInfo("SNVT_lev_percent", FileScope.First, lonService.ProgramId))
 			Return commandVariable
 		End Function
 
@@ -266,7 +266,7 @@ Namespace Configuration.ShortStack
 			Dim lonService As ILonService = DevicePlatform.Device.GetService(Of ILonService)()
 
 			Dim positionVariable As INetworkVariable = CType(lonService.LonMarkObjects(LmoName).GetObjectFromQuery("NetworkVariables:ProgrammaticName=" & PositionNetworkVariableName, False), INetworkVariable)
-			CType(positionVariable, ILonDataObject).ChangeFormat(New TypeFormatInfo("SNVT_lev_percent", FileScope.UserScope, lonService.ProgramId))
+			CType(positionVariable, ILonDataObject).ChangeFormat(New TypeFormatInfo("SNVT_lev_percent", FileScope.First, lonService.ProgramId))
 			Return positionVariable
 		End Function
 
@@ -590,7 +590,7 @@ Namespace Configuration.ShortStack
 
       Dim nv As INetworkVariable = GetNetworkVariables(0)
       ' Type changes go ahead only if the server supports them or the device is online.
-      If Not DevicePlatform.Device.GetService(Of ILonService).IsFeatureSupported(ServerFeature.ChangeVariableType) AndAlso Not DevicePlatform.DeviceIsOnline Then
+      If Not DevicePlatform.Device.GetService(Of ILonService).IsFeatureSupported(ServerFeature.NetworkVariableChangeTypeOffline) AndAlso Not DevicePlatform.DeviceIsOnline Then
         Return 'Cannot set type is cannot be changed
       End If
 

@@ -315,7 +315,7 @@ Namespace Configuration.ShortStack
         ' The type is changed only when virtual editing is supported or the device is offline with
         ' an image. A bound variable keeps its type. In every other case the call returns
         ' silently.
-        If service.IsFeatureSupported(ServerFeature.VirtualNetworkEditing) OrElse service.State = DeviceState.OfflineWithImage Then
+        If service.IsFeatureSupported(ServerFeature.NetworkVariableChangeTypeOffline) OrElse service.State = DeviceState.OfflineWithImage Then
 
           If Not nvs(0).IsBound Then
             nvs(0).ChangeType(Type, False)

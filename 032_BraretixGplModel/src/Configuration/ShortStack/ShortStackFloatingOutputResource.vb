@@ -186,10 +186,10 @@ Namespace Configuration.ShortStack
       Me.Properties.Add(New ScalarProperty(Me, "OpenOutput", ScalarPropertyType.SignedInteger8Bits))
       Me.Properties.Add(New StringProperty(Me, "OpenOutputName", 32))
 
-      Me.Properties.Add(New ScalarWithUnitsProperty(Me, "MinPulseOn", ScalarPropertyType.UnsignedInteger16Bits, UnitsManager.GetUnit(EngineeringUnits.TimeMilliseconds)))
-      Me.Properties.Add(New ScalarWithUnitsProperty(Me, "MinPulseOff", ScalarPropertyType.UnsignedInteger16Bits, UnitsManager.GetUnit(EngineeringUnits.TimeMilliseconds)))
-      Me.Properties.Add(New ScalarWithUnitsProperty(Me, "ResyncDeadBand", ScalarPropertyType.Real32Bits, UnitsManager.GetUnit(EngineeringUnits.PercentAbsolute)))
-      Me.Properties.Add(New ScalarWithUnitsProperty(Me, "DriveTime", ScalarPropertyType.UnsignedInteger32Bits, UnitsManager.GetUnit(EngineeringUnits.TimeMilliseconds)))
+      Me.Properties.Add(New ScalarWithUnitsProperty(Me, "MinPulseOn", ScalarPropertyType.UnsignedInteger16Bits, UnitsManager.GetUnit(EngineeringUnits.Milliseconds)))
+      Me.Properties.Add(New ScalarWithUnitsProperty(Me, "MinPulseOff", ScalarPropertyType.UnsignedInteger16Bits, UnitsManager.GetUnit(EngineeringUnits.Milliseconds)))
+      Me.Properties.Add(New ScalarWithUnitsProperty(Me, "ResyncDeadBand", ScalarPropertyType.Real32Bits, UnitsManager.GetUnit(EngineeringUnits.Percent)))
+      Me.Properties.Add(New ScalarWithUnitsProperty(Me, "DriveTime", ScalarPropertyType.UnsignedInteger32Bits, UnitsManager.GetUnit(EngineeringUnits.Milliseconds)))
 
       Me.Properties.Add(New EnumerationProperty(Of FloatingOutputDirection)(Me, "Direction", 2))
       Me.Properties.Add(New BitFieldProperty(Me, "Options", 16))

@@ -801,9 +801,9 @@ Namespace Configuration.ShortStack
 
             Dim originalUnit As Unit
             If String.Equals(thermistorInfo.Degrees, "C", StringComparison.InvariantCultureIgnoreCase) Then
-                originalUnit = Units.UnitsManager.GetUnit(EngineeringUnits.Degrees_Celsius)
+                originalUnit = Units.UnitsManager.GetUnit(EngineeringUnits.DegreesCelsius)
             ElseIf String.Equals(thermistorInfo.Degrees, "F", StringComparison.InvariantCultureIgnoreCase) Then
-                originalUnit = Units.UnitsManager.GetUnit(EngineeringUnits.Degrees_Fahrenheit)
+                originalUnit = Units.UnitsManager.GetUnit(EngineeringUnits.DegreesFahrenheit)
             Else
                 Throw New NotSupportedException($"{thermistorInfo.Degrees} is not a supported degrees value for thermistor type id {ThermistorType.Value} in definition file.")
             End If
@@ -820,9 +820,9 @@ Namespace Configuration.ShortStack
             End If
 
             If measurementSystem = MeasurementSystem.US Then
-                targetUnit = Units.UnitsManager.GetUnit(EngineeringUnits.Degrees_Fahrenheit)
+                targetUnit = Units.UnitsManager.GetUnit(EngineeringUnits.DegreesFahrenheit)
             Else
-                targetUnit = Units.UnitsManager.GetUnit(EngineeringUnits.Degrees_Celsius)
+                targetUnit = Units.UnitsManager.GetUnit(EngineeringUnits.DegreesCelsius)
             End If
 
             ' Copies only as many points as both tables hold, converting Y from the definition's
@@ -1391,7 +1391,7 @@ Namespace Configuration.ShortStack
                 Dim nv As INetworkVariable = DirectCast(lonService.LonMarkObjects.Item("Program").GetObjectFromQuery("NetworkVariables:ProgrammaticName=" & CommonOutputVariableName, False), INetworkVariable)
                 ' The common variable is always given the group format for this input, scoped to
                 ' the device's program id.
-                DirectCast(nv, ILonDataObject).ChangeFormat(New TypeFormatInfo(CommonOutputVariableFormat, Drf.FileScope.Unknown, lonService.ProgramId))
+                DirectCast(nv, ILonDataObject).ChangeFormat(New TypeFormatInfo(CommonOutputVariableFormat, Drf.FileScope.First, lonService.ProgramId))
                 Return nv
             End If
         End Function
@@ -1647,7 +1647,7 @@ Namespace Configuration.ShortStack
 
             ' Without device restore support, an offline device is left untouched. Bound NVs keep
             ' their type.
-            If Not DevicePlatform.Device.GetService(Of ILonService)().IsFeatureSupported(ServerFeature.DeviceRestore) AndAlso Not Me.DevicePlatform.DeviceIsOnline Then
+            If Not DevicePlatform.Device.GetService(Of ILonService)().IsFeatureSupported(ServerFeature.NetworkVariableChangeTypeOffline) AndAlso Not Me.DevicePlatform.DeviceIsOnline Then
                 Return
             End If
 
@@ -1734,15 +1734,15 @@ Namespace Configuration.ShortStack
                     ' The setpoint offset is a shift, so US projects use delta Fahrenheit. A
                     ' thermistor reads an absolute temperature and uses plain Fahrenheit.
                     If measurementSystem = MeasurementSystem.Metric Then
-                        Me.ResourceFormat = New EngineeringUnitsFormat(EngineeringUnits.Degrees_Celsius)
+                        Me.ResourceFormat = New EngineeringUnitsFormat(EngineeringUnits.DegreesCelsius)
                     Else
-                        Me.ResourceFormat = New EngineeringUnitsFormat(EngineeringUnits.Delta_Degrees_Fahrenheit)
+                        Me.ResourceFormat = New EngineeringUnitsFormat(EngineeringUnits.DeltaDegreesFahrenheit)
                     End If
                 Case InputSignalInterpretation.Thermistor
                     If measurementSystem = MeasurementSystem.Metric Then
-                        Me.ResourceFormat = New EngineeringUnitsFormat(EngineeringUnits.Degrees_Celsius)
+                        Me.ResourceFormat = New EngineeringUnitsFormat(EngineeringUnits.DegreesCelsius)
                     Else
-                        Me.ResourceFormat = New EngineeringUnitsFormat(EngineeringUnits.Degrees_Fahrenheit)
+                        Me.ResourceFormat = New EngineeringUnitsFormat(EngineeringUnits.DegreesFahrenheit)
                     End If
             End Select
         End Sub
@@ -1781,7 +1781,7 @@ Namespace Configuration.ShortStack
             ' US temperature-difference formats are forced to delta Fahrenheit, whatever unit the
             ' mapping returned.
             If Format.FormatName.ToLower Like "snvt_temp*diff*" AndAlso Format.ConversionInfo.MeasurementSystem = MeasurementSystem.US Then
-                unit = Units.UnitsManager.GetUnit(EngineeringUnits.Delta_Degrees_Fahrenheit)
+                unit = Units.UnitsManager.GetUnit(EngineeringUnits.DeltaDegreesFahrenheit)
             End If
 
             ' While the device platform changes, or without a project, the resource format is left

@@ -854,7 +854,7 @@ Namespace Configuration.ShortStack
             ' The common NV belongs to the "Program" object, not to this output's LonMark object.
             ' Its format is applied again on every call, with device scope and the program id.
             Dim commonNv As Braretix.Network.Data.Lon.INetworkVariable = DirectCast(CType(lonService.LonMarkObjects("Program"), ILonObject).GetObjectFromQuery("NetworkVariables:ProgrammaticName=" & CommonOutputVariableName, False), Braretix.Network.Data.Lon.INetworkVariable)
-            commonNv.ChangeFormat(New Braretix.Network.Data.Lon.TypeFormatInfo(CommonOutputVariableFormat, Braretix.Network.Data.Lon.Drf.FileScope.Device, lonService.ProgramId))
+            commonNv.ChangeFormat(New Braretix.Network.Data.Lon.TypeFormatInfo(CommonOutputVariableFormat, Braretix.Network.Data.Lon.Drf.FileScope.First, lonService.ProgramId))
             Return commonNv
         End Function
 
@@ -1148,7 +1148,7 @@ Namespace Configuration.ShortStack
             ' Types change only when the server supports the reserved feature or the device is
             ' online. Bound NVs keep their type. The NV definition resource at index 0 is then
             ' configured asynchronously.
-            If lonService.IsFeatureSupported(Braretix.Network.Data.Lon.ServerFeature.IsReservedFeatureOn) OrElse DevicePlatform.DeviceIsOnline Then
+            If lonService.IsFeatureSupported(Braretix.Network.Data.Lon.ServerFeature.NetworkVariableChangeTypeOffline) OrElse DevicePlatform.DeviceIsOnline Then
                 For Each nv In nvs
                     If Not nv.IsBound Then
                         ' Each NV gets its own clone of Type.

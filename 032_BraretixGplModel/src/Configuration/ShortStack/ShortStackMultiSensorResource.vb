@@ -213,7 +213,7 @@ Namespace Configuration.ShortStack
         Public Function GetCommonNetworkVariable() As INetworkVariable
             Dim lonService As ILonService = DevicePlatform.Device.GetService(Of ILonService)()
             Dim nv As INetworkVariable = CType(CType(lonService.LonMarkObjects("Program"), ILonObject).GetObjectFromQuery("NetworkVariables:ProgrammaticName=" & CommonOutputVariableName, False), INetworkVariable)
-            nv.ChangeFormat(New TypeFormatInfo(GetCommonResource().GetCommonVariableFormat(), FileScope.ApplicationLayer, lonService.ProgramId))
+            nv.ChangeFormat(New TypeFormatInfo(GetCommonResource().GetCommonVariableFormat(), FileScope.First, lonService.ProgramId))
             Return nv
         End Function
 

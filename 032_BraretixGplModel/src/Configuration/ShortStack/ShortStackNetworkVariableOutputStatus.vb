@@ -225,7 +225,7 @@ Namespace Configuration.ShortStack
       Dim v As INetworkVariable = GetNetworkVariables()(0)
       ' The type is skipped only when changeable types are unsupported and the device is also
       ' offline.
-      If Not Me.DevicePlatform.Device.GetService(Of ILonService).IsFeatureSupported(ServerFeature.ChangeableNVTypes) AndAlso (Not Me.DevicePlatform.DeviceIsOnline) Then
+      If Not Me.DevicePlatform.Device.GetService(Of ILonService).IsFeatureSupported(ServerFeature.NetworkVariableChangeTypeOffline) AndAlso (Not Me.DevicePlatform.DeviceIsOnline) Then
         Return
       End If
       v.ChangeType(Me.Type.Clone(), False)

@@ -138,8 +138,8 @@ Namespace Configuration.ShortStack
       Me.ConfigurationPropertyBindings.Add(New ConfigurationPropertyBindingInfo(CovPeriod, $"LonMarkObjects:ProgrammaticName=""{LmoName}""/NetworkVariables:ProgrammaticName={VariableName}/ConfigurationProperties:ProgrammaticName=SCPTmaxRcvTime"))
       Me.ConfigurationPropertyBindings.Add(New ConfigurationPropertyBindingInfo(DefaultOutput, $"LonMarkObjects:ProgrammaticName=""{LmoName}""/NetworkVariables:ProgrammaticName={VariableName}/ConfigurationProperties:ProgrammaticName=SCPTdefOutput"))
       Me.ConfigurationPropertyBindings.Add(New ConfigurationPropertyBindingInfo(Usage, $"LonMarkObjects:ProgrammaticName=""{LmoName}""/NetworkVariables:ProgrammaticName={VariableName}/ConfigurationProperties:ProgrammaticName=SCPTnvUsage"))
-      CovPeriod.Format = New Network.Data.Lon.TypeFormatInfo(Network.Data.Lon.Standard.Drf.ConfigurationPropertyId.SCPTmaxRcvTime)
-      Usage.Format = New Network.Data.Lon.TypeFormatInfo(Network.Data.Lon.Standard.Drf.ConfigurationPropertyId.SCPTnvUsage)
+      CovPeriod.Format = New Network.Data.Lon.TypeFormatInfo("SCPTmaxRcvTime")
+      Usage.Format = New Network.Data.Lon.TypeFormatInfo("SCPTnvUsage")
       ' DefaultOutput holds a value of the variable's own type, so it takes a clone of the
       ' variable format. OnNetworkVariableFormatChanged re-clones it when the type changes.
       DefaultOutput.Format = Format.Clone()
@@ -360,8 +360,8 @@ Namespace Configuration.ShortStack
       ' Unlike LmoName, this needs DevicePlatform and its Device to be set. The service is used
       ' only for its ProgramId.
       Dim lonService = Me.DevicePlatform.Device.GetService(Of Network.Data.Lon.ILonService)()
-      CovMinSendTime.Format = New Network.Data.Lon.TypeFormatInfo(Network.Data.Lon.Standard.Drf.ConfigurationPropertyId.SCPTminSendTime, lonService.ProgramId)
-      CovPeriod.Format = New Network.Data.Lon.TypeFormatInfo(Network.Data.Lon.Standard.Drf.ConfigurationPropertyId.SCPTmaxSendTime, lonService.ProgramId)
+      CovMinSendTime.Format = New Network.Data.Lon.TypeFormatInfo("SCPTminSendTime", lonService.ProgramId)
+      CovPeriod.Format = New Network.Data.Lon.TypeFormatInfo("SCPTmaxSendTime", lonService.ProgramId)
       ' The increment format depends on Format, so Format must already be set at this point.
       AssignCovIncrementFormat()
 

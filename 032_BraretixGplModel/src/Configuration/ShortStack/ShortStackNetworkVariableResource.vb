@@ -307,7 +307,7 @@ Namespace Configuration.ShortStack
 
             ' The type is only changed when dynamic creation is supported or the device is online,
             ' and never on a bound network variable.
-            If DevicePlatform.Device.GetService(Of ILonService).IsFeatureSupported(ServerFeature.LonDynamicCreation) OrElse DevicePlatform.DeviceIsOnline Then
+            If DevicePlatform.Device.GetService(Of ILonService).IsFeatureSupported(ServerFeature.NetworkVariableChangeTypeOffline) OrElse DevicePlatform.DeviceIsOnline Then
                 If Not nvar.IsBound Then
                     ' The type is changed before the format, so the format is applied to a
                     ' variable that already has the matching type.

@@ -215,7 +215,7 @@ Namespace Configuration.ShortStack
             Dim statusInfo As ShortStackNetworkVariableStatusInfo = GetNetworkVariableStatusInfo(associatedResource.GetType())
             Dim minIdx As Integer = GetMinIndex(statusInfo, associatedResource.Index)
             Dim maxIdx As Integer = GetMaxIndex(statusInfo, associatedResource.Index)
-            Return New TypeFormatInfo(String.Format(statusInfo.NetworkVariableFormat, minIdx, maxIdx), FileScope.ApplicationLayer, associatedResource.DevicePlatform.Device.GetService(Of ILonService)().ProgramId)
+            Return New TypeFormatInfo(String.Format(statusInfo.NetworkVariableFormat, minIdx, maxIdx), Drf.FileScope.First, associatedResource.DevicePlatform.Device.GetService(Of ILonService)().ProgramId)
         End Function
 
 #End Region

@@ -131,7 +131,7 @@ Namespace Configuration.ShortStack
 
             ' Fields are only indexed by position after the variable is given the program's type
             ' format.
-            CType(nv, ILonDataObject).ChangeFormat(New Network.Data.Lon.TypeFormatInfo(OutputVariableFormat, Drf.FileScope.None, lons.ProgramId))
+            CType(nv, ILonDataObject).ChangeFormat(New Network.Data.Lon.TypeFormatInfo(OutputVariableFormat, Drf.FileScope.First, lons.ProgramId))
 
             Return nv
         End Function

@@ -162,12 +162,12 @@ Namespace Configuration.ShortStack
                 changeableTypes.Add(item.ToLower)
             Next
 
-            Dim systemFile As Braretix.Network.Data.Lon.Drf.TypeFile = DrfManager.GetFileFromProgramId(Of Braretix.Network.Data.Lon.Drf.TypeFile)(Braretix.Network.Data.Lon.Drf.FileScope.System, Braretix.Network.Data.Lon.ProgramIdInfo.Empty, True)
+            Dim systemFile As Braretix.Network.Data.Lon.Drf.TypeFile = DrfManager.GetFileFromProgramId(Of Braretix.Network.Data.Lon.Drf.TypeFile)(Braretix.Network.Data.Lon.Drf.FileScope.Standard, Braretix.Network.Data.Lon.ProgramIdInfo.Empty, True)
 
 
-            For Each node As Braretix.Network.Data.Lon.Drf.TreeNodeBase In systemFile.Types(Braretix.Network.Data.Lon.Drf.TypeTreeSource.Nv).Values
+            For Each node As Braretix.Network.Data.Lon.Drf.TreeNodeBase In systemFile.Types(Braretix.Network.Data.Lon.Drf.TypeTreeSource.NetworkVariable).Values
                 If node.IsStructure AndAlso changeableTypes.Contains(node.Name.ToLower()) Then
-                    Me.m_Types.Add(New Braretix.Network.Data.Lon.TypeFormatInfo(node.NodeInfo.TypeIndex, DirectCast(node.NodeInfo.TypeFile, Drf.DrfFile).Scope, DirectCast(node.NodeInfo.TypeFile, Drf.DrfFile).ProgramId, Braretix.Network.Data.Lon.Drf.TypeTreeSource.Nv))
+                    Me.m_Types.Add(New Braretix.Network.Data.Lon.TypeFormatInfo(node.NodeInfo.TypeIndex, DirectCast(node.NodeInfo.TypeFile, Drf.DrfFile).Scope, DirectCast(node.NodeInfo.TypeFile, Drf.DrfFile).ProgramId, Braretix.Network.Data.Lon.Drf.TypeTreeSource.NetworkVariable))
                 End If
             Next
 
@@ -279,7 +279,7 @@ Namespace Configuration.ShortStack
         ''' 1-based position, and an entry is appended the first time the file is seen.
         ''' </summary>
         Private Function GetDrfFileIndex(ByVal drfFile As Braretix.Network.Data.Lon.Drf.TypeFile) As Integer
-            If DirectCast(drfFile, Drf.DrfFile).Scope = Braretix.Network.Data.Lon.Drf.FileScope.System Then
+            If DirectCast(drfFile, Drf.DrfFile).Scope = Braretix.Network.Data.Lon.Drf.FileScope.Standard Then
                 Return 0
             End If
 
@@ -473,24 +473,24 @@ Namespace Configuration.ShortStack
                     Return fieldType
                 Case NodeType.Float
                     Return NetworkVariableFieldType.Float
-                Case NodeType.SignedBinary8Bytes
+                Case NodeType.SignedShort
                     Return NetworkVariableFieldType.SignedShort
-                Case NodeType.SignedBinary4Bytes
+                Case NodeType.SignedLong
                     Return NetworkVariableFieldType.SignedLong
-                Case NodeType.SignedBinary16Bytes
+                Case NodeType.SignedQuad
                     Return NetworkVariableFieldType.SignedQuad
-                Case NodeType.SignedBinary2Bytes
+                Case NodeType.SignedShort
                     Return NetworkVariableFieldType.SignedShort
-                Case NodeType.UnsignedBinary2Bytes
+                Case NodeType.UnsignedShort
                     Return NetworkVariableFieldType.UnsignedShort
-                Case NodeType.UnsignedBinary4Bytes
+                Case NodeType.UnsignedLong
                     Return NetworkVariableFieldType.UnsignedLong
-                Case NodeType.UnsignedBinary16Bytes
+                Case NodeType.UnsignedQuad
                     Return NetworkVariableFieldType.UnsignedQuad
                     ' Tolerate 1-byte types here.
-                Case NodeType.UnsignedBinary1Byte
+                Case NodeType.UnsignedChar
                     Return NetworkVariableFieldType.UnsignedShort
-                Case NodeType.SignedBinary1Byte
+                Case NodeType.SignedChar
                     Return NetworkVariableFieldType.SignedShort
             End Select
         End Function

@@ -43,7 +43,7 @@ Public Class ShortStackObjectResourceModifyHelper
     Dim nviModify As Network.Data.Lon.INetworkVariable = CType(lonService.GetObjectFromQuery("LonMarkObjects/NetworkVariables:ProgrammaticName=nviModify", False), Network.Data.Lon.INetworkVariable)
     ' The format is switched before the fields are written, because the field positions 0 to 3
     ' below follow UNVT_modify_val2.
-    nviModify.ChangeFormat(New Network.Data.Lon.TypeFormatInfo("UNVT_modify_val2", Network.Data.Lon.Drf.FileScope.System, lonService.ProgramId), True)
+    nviModify.ChangeFormat(New Network.Data.Lon.TypeFormatInfo("UNVT_modify_val2", Network.Data.Lon.Drf.FileScope.First, lonService.ProgramId), True)
 
     Select Case True
 

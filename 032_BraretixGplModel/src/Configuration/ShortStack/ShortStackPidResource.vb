@@ -153,7 +153,7 @@ Namespace Configuration.ShortStack
             BinaryConverter.PutBytes(Me.Index, buffer, 1, Endianness.LittleEndian)
             buffer(6) = CByte(0)
             ' The reply replaces the request buffer. A Nothing reply means no value came back.
-            buffer = DirectCast(DevicePlatform, ShortStackPlatform).SendPrivateTransferMessage(ExplicitMessageType.RequestResponse, PrivateTransferService.ReadWriteMemoryElement, buffer)
+            buffer = DirectCast(DevicePlatform, ShortStackPlatform).SendPrivateTransferMessage(ExplicitMessageType.Read, PrivateTransferService.ReadWriteMemoryElement, buffer)
             If buffer IsNot Nothing Then
                 Return BinaryConverter.ToSingle(buffer, 7, Endianness.LittleEndian)
             Else

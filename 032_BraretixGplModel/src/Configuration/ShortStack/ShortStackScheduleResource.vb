@@ -286,7 +286,7 @@ Namespace Configuration.ShortStack
             Dim variables = Me.GetNetworkVariables()
             ' Nothing changes unless the server supports changing NV types or the device is
             ' online. In that case no definition update is sent either.
-            If DevicePlatform.Device.GetService(Of ILonService)().IsFeatureSupported(ServerFeature.ChangeNVType) OrElse DevicePlatform.DeviceIsOnline Then
+            If DevicePlatform.Device.GetService(Of ILonService)().IsFeatureSupported(ServerFeature.NetworkVariableChangeTypeOffline) OrElse DevicePlatform.DeviceIsOnline Then
                 For Each var In variables
                     ' Bound variables keep their current type.
                     If Not var.IsBound Then

@@ -89,9 +89,9 @@ Public Class ShortStackSmartButtonResource
   End Sub
 
   Protected Overrides Sub InitializeProperties()
-    Properties.Add(New ScalarWithUnitsProperty(Me, "Offset", ScalarPropertyType.Real32Bits, EngineeringUnits.DeltaF))
-    Properties.Add(New ScalarWithUnitsProperty(Me, "SetpointMinValue", ScalarPropertyType.Real32Bits, EngineeringUnits.DeltaF))
-    Properties.Add(New ScalarWithUnitsProperty(Me, "SetpointMaxValue", ScalarPropertyType.Real32Bits, EngineeringUnits.DeltaF))
+    Properties.Add(New ScalarWithUnitsProperty(Me, "Offset", ScalarPropertyType.Real32Bits, EngineeringUnits.DeltaDegreesFahrenheit))
+    Properties.Add(New ScalarWithUnitsProperty(Me, "SetpointMinValue", ScalarPropertyType.Real32Bits, EngineeringUnits.DeltaDegreesFahrenheit))
+    Properties.Add(New ScalarWithUnitsProperty(Me, "SetpointMaxValue", ScalarPropertyType.Real32Bits, EngineeringUnits.DeltaDegreesFahrenheit))
     Properties.Add(New BitFieldProperty(Me, "Options", 8))
     Properties.Add(New ScalarWithUnitsProperty(Me, "Timeout", ScalarPropertyType.UnsignedInteger32Bits, EngineeringUnits.Hours))
     Properties.Add(New ScalarProperty(Me, "ObjectType", ScalarPropertyType.UnsignedInteger8Bits))

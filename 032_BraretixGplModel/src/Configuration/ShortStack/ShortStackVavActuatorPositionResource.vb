@@ -85,7 +85,7 @@ Namespace Configuration.ShortStack
             Dim nv As INetworkVariable = CType(CType(lonService.LonMarkObjects(LmoName), ILonObject).GetObjectFromQuery("NetworkVariables:ProgrammaticName=" & NetworkVariableName, False), INetworkVariable)
             ' The format is set to SNVT_lev_percent on every call, so the value is read as a
             ' percentage.
-            CType(nv, ILonDataObject).ChangeFormat(New TypeFormatInfo("SNVT_lev_percent", FileScope.Any, lonService.ProgramId))
+            CType(nv, ILonDataObject).ChangeFormat(New TypeFormatInfo("SNVT_lev_percent", FileScope.First, lonService.ProgramId))
             Return nv
         End Function
 

@@ -115,7 +115,7 @@ Namespace Configuration.ShortStack
                     m_Monitor.StartMonitoring()
                 End Try
                 ' Send learn command                
-                Platform.SendPrivateTransferMessage(ExplicitMessageType.Explicit, PrivateTransferService.WriteMemory, New [Byte]() {StartLearnCode})
+                Platform.SendPrivateTransferMessage(ExplicitMessageType.Write, PrivateTransferService.LearnCommand, New [Byte]() {StartLearnCode})
                 ' The flag is set only once the start command was sent. If sending throws, it
                 ' stays False and StopLearnMode will not act.
                 m_LearnModeActive = True
@@ -144,7 +144,7 @@ Namespace Configuration.ShortStack
                     m_Monitor = Nothing
 
                     ' Send stop learn command
-                    Platform.SendPrivateTransferMessage(ExplicitMessageType.Explicit, PrivateTransferService.WriteMemory, New [Byte]() {StopLearnCode})
+                    Platform.SendPrivateTransferMessage(ExplicitMessageType.Write, PrivateTransferService.LearnCommand, New [Byte]() {StopLearnCode})
                 End If
             Catch ex As Exception
                 ErrorManager.LogError(ex, "Unable to send the stop Learn command to the device. The error was: ")

@@ -794,7 +794,7 @@ Namespace Configuration.ShortStack
             ' The variable is looked up by the common resource's programmatic name and
             ' re-formatted on every call, so Read and IsManual each build it again.
             Dim nv = CType(CType(service.LonMarkObjects("Program"), ILonObject).GetObjectFromQuery("NetworkVariables:ProgrammaticName=" & GetCommonResource.GetCommonVariableName(), False), INetworkVariable)
-            nv.ChangeFormat(New TypeFormatInfo(GetCommonResource.GetCommonVariableFormat(), Drf.FileScope.All, service.ProgramId))
+            nv.ChangeFormat(New TypeFormatInfo(GetCommonResource.GetCommonVariableFormat(), Drf.FileScope.First, service.ProgramId))
 
             Return nv
         End Function

@@ -136,7 +136,7 @@ Namespace Configuration.ShortStack
 
 
                 ' Write the message tag (this fires the private transfer command)
-                Me.Platform.SendPrivateTransferMessage(ExplicitMessageType.Synchronous, PrivateTransferService.LearnCommand, New Byte() {StartLearnCode})
+                Me.Platform.SendPrivateTransferMessage(ExplicitMessageType.Write, PrivateTransferService.LearnCommand, New Byte() {StartLearnCode})
                 ' This is set only after the send has returned, so StopLearnMode sends a stop only
                 ' for a start that went out.
                 Me.m_LearnModeActive = True
@@ -163,7 +163,7 @@ Namespace Configuration.ShortStack
                     Me.m_Monitor.StopMonitoring()
                     Me.m_Monitor = Nothing
 
-                    Me.Platform.SendPrivateTransferMessage(ExplicitMessageType.Synchronous, PrivateTransferService.LearnCommand, New Byte() {StopLearnCode})
+                    Me.Platform.SendPrivateTransferMessage(ExplicitMessageType.Write, PrivateTransferService.LearnCommand, New Byte() {StopLearnCode})
                 End If
             Catch ex As Exception
                 ErrorManager.LogError(ex, "Unable to send the stop Learn command to the device. The error was: ")

@@ -83,7 +83,7 @@ Namespace Configuration.ShortStack.Variables
         Public Shared Function GetValueType(node As TreeNodeBase) As SimpleVariableType
             ' A 1-bit bitfield maps to Boolean, a wider one to Bitfield, then enum to Enum and
             ' scalar to Numeric. Anything else, Nothing included, maps to String.
-            Return If(TypeOf node Is BitFieldTreeNode, If(DirectCast(node, BitFieldTreeNode).BitSize = 1, SimpleVariableType.Boolean, SimpleVariableType.Bitfield),
+            Return If(TypeOf node Is BitFieldTreeNode, If(DirectCast(node, BitFieldTreeNode).BitSize = 1, SimpleVariableType.Boolean, SimpleVariableType.Numeric),
                    If(TypeOf node Is EnumTreeNode, SimpleVariableType.Enum,
                    If(TypeOf node Is ScalarTreeNode, SimpleVariableType.Numeric,
                                                    SimpleVariableType.String)))

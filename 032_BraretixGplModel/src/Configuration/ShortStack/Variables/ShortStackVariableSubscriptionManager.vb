@@ -54,7 +54,7 @@ Namespace Configuration.ShortStack.Variables
             Me.m_Variables = New PowerList(Of ShortStackLiveVariable)() With {.AllowMultipleInstances = False, .AllowNullValues = False}
         End Sub
 
-        Public Sub Initialize()
+        Public Sub Initialize() Implements IPropertySubscriptionManager.Initialize
             ' Variables that exist now are registered before polling starts. Later ones arrive
             ' through the VariableAdded handler.
             For Each var As ShortStackLiveVariable In Me.m_VariableManager.GetVariables(Of ShortStackLiveVariable)()

@@ -846,12 +846,12 @@ Namespace Configuration.ShortStack.ViewModel
                 Case ConfigurationAction.Assign
                     Select Case SignalInterpretation.Value
                         Case InputSignalInterpretation.Thermistor
-                            If ObjectUnit.Value = EngineeringUnits.Degree_C Then
-                                Offset.SetBaseUnits(Units.UnitsManager.GetUnit(EngineeringUnits.Degree_C_Interval))
-                            ElseIf ObjectUnit.Value = EngineeringUnits.Degree_F Then
-                                Offset.SetBaseUnits(Units.UnitsManager.GetUnit(EngineeringUnits.Degree_F_Interval))
-                            ElseIf ObjectUnit.Value = EngineeringUnits.Degree_K Then
-                                Offset.SetBaseUnits(Units.UnitsManager.GetUnit(EngineeringUnits.Degree_K_Interval))
+                            If ObjectUnit.Value = EngineeringUnits.DegreesCelsius Then
+                                Offset.SetBaseUnits(Units.UnitsManager.GetUnit(EngineeringUnits.DeltaDegreesCelsius))
+                            ElseIf ObjectUnit.Value = EngineeringUnits.DegreesFahrenheit Then
+                                Offset.SetBaseUnits(Units.UnitsManager.GetUnit(EngineeringUnits.DeltaDegreesFahrenheit))
+                            ElseIf ObjectUnit.Value = EngineeringUnits.DegreesKelvin Then
+                                Offset.SetBaseUnits(Units.UnitsManager.GetUnit(EngineeringUnits.DeltaDegreesKelvin))
                             Else
                                 Offset.SetBaseUnits(UnitFromObject)
                             End If

@@ -650,7 +650,7 @@ Namespace Configuration.ShortStack.ViewModel
                         ' Digital gets volts RALNEZO with a 0 to 12 range only on "HOA"
                         ' platforms. Otherwise it stays cleared.
                         If Me.ModelResource.DevicePlatform IsNot Nothing AndAlso Me.ModelResource.DevicePlatform.SupportsRequirement("HOA") Then
-                            properties.ForEach(Sub(prop) prop.SetBaseUnits(Braretix.Network.Data.Units.UnitsManager.GetUnit(EngineeringUnits.voltsDc)))
+                            properties.ForEach(Sub(prop) prop.SetBaseUnits(Braretix.Network.Data.Units.UnitsManager.GetUnit(EngineeringUnits.Volts)))
                             properties.ForEach(Sub(prop) prop.AddAttribute(New RangeAttribute(0, 12)))
                         End If
                     Case OutputSignalType.PulseWidthModulation
@@ -663,7 +663,7 @@ Namespace Configuration.ShortStack.ViewModel
                     Case OutputSignalType.Analog0To10Volts
                         'Update release to add the appropriate range and units.
                         properties.Remove(Me.Default)
-                        properties.ForEach(Sub(prop) prop.SetBaseUnits(Braretix.Network.Data.Units.UnitsManager.GetUnit(EngineeringUnits.voltsDc)))
+                        properties.ForEach(Sub(prop) prop.SetBaseUnits(Braretix.Network.Data.Units.UnitsManager.GetUnit(EngineeringUnits.Volts)))
                         properties.ForEach(Sub(prop) prop.AddAttribute(New RangeAttribute(0, 10)))
 
                         'Add percentage for default.
@@ -675,7 +675,7 @@ Namespace Configuration.ShortStack.ViewModel
                     Case OutputSignalType.Analog0To20Milliamps
                         'Update release to add the appropriate range and units.
                         properties.Remove(Me.Default)
-                        properties.ForEach(Sub(prop) prop.SetBaseUnits(Braretix.Network.Data.Units.UnitsManager.GetUnit(EngineeringUnits.milliAmps)))
+                        properties.ForEach(Sub(prop) prop.SetBaseUnits(Braretix.Network.Data.Units.UnitsManager.GetUnit(EngineeringUnits.Milliamperes)))
                         properties.ForEach(Sub(prop) prop.AddAttribute(New RangeAttribute(0, 20)))
 
                         'Add percentage for default.

@@ -317,7 +317,7 @@ Namespace Configuration.ShortStack.ViewModel
                         Case node.Name.Equals("time_to_next_state")
                             AddViewModelPropertyWithReference(node,
                                 New PropertyWithUnits(Of Integer)(Me, "TimeToNextState",
-                                    UnitsManager.GetUnit(EngineeringUnits.UNITS_MINUTES)))
+                                    UnitsManager.GetUnit(EngineeringUnits.Minutes)))
                     End Select
                 Next
 
@@ -446,7 +446,7 @@ Namespace Configuration.ShortStack.ViewModel
                         Case node.Name.Equals("time_to_next_state")
                             AddViewModelPropertyWithReference(node,
                                 New PropertyWithUnits(Of Integer)(Me, "TimeToNextState",
-                                    UnitsManager.GetUnit(EngineeringUnits.UNITS_MINUTES)))
+                                    UnitsManager.GetUnit(EngineeringUnits.Minutes)))
                     End Select
                 Next
 
