@@ -119,7 +119,7 @@ Namespace Configuration.ShortStack
         ' The change event and the project-change notice fire only when the type actually differs.
         ' A clone is stored rather than the caller's instance.
         If (m_Type <> value) Then
-          Dim e As New Braretix.Shared.Properties.PropertyChangedEventArgs(Me, "Type", m_Type, value)
+          Dim e As New Braretix.Gpl.Model.PropertyChangedEventArgs(Me, "Type", m_Type, value)
           m_Type = value.Clone()
           OnPropertyChanged(e)
 
@@ -141,7 +141,7 @@ Namespace Configuration.ShortStack
       Set(ByVal value As TypeFormatInfo)
         ' There is no equality check, so every assignment raises a change event. DefaultOutput
         ' takes a clone, so the default value is encoded in the same format as the variable.
-        Dim e As New Braretix.Shared.Properties.PropertyChangedEventArgs(Me, "Format", m_Format, value)
+        Dim e As New Braretix.Gpl.Model.PropertyChangedEventArgs(Me, "Format", m_Format, value)
         m_Format = value
         DefaultOutput.Format = value.Clone()
 

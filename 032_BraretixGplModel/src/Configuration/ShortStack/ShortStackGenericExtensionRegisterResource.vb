@@ -131,7 +131,7 @@ Namespace Configuration.ShortStack
 		''' </summary>
 		Protected Overrides Sub InitializeProperties()
 			Me.Properties.Add(New ScalarProperty(Me, "ModuleNumber", ScalarPropertyType.UnsignedInteger8Bits))
-			Me.Properties.Add(New EnumerationProperty(Of GenericExtensionRegisterType)(Me, "RegisterType", GenericExtensionRegisterType.Intermodule))
+			Me.Properties.Add(New EnumerationProperty(Of GenericExtensionRegisterType)(Me, "RegisterType", 1))
 			Me.Properties.Add(New ScalarProperty(Me, "Address", ScalarPropertyType.UnsignedInteger16Bits))
 			Me.Properties.Add(New ExtendedBitFieldProperty(Me, "Options", New Integer() {4, 1, 3}))
 			' Names must follow the order of the widths above: DataType takes 4 bits, ReadWrite 1

@@ -109,7 +109,7 @@ Namespace Configuration.ShortStack
 			RemoveInvalidInfos()
 
 			Dim infoDic As New Dictionary(Of String, ConfigurationPropertyInfo)
-			For Each info In ConfigurationPropertyInfos
+			For Each info As ConfigurationPropertyInfo In ConfigurationPropertyInfos
 				' Add throws on a duplicate path, so the stored list must hold each path once.
 				infoDic.Add(info.Path, info)
 			Next

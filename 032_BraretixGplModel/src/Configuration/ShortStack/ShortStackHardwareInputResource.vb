@@ -511,8 +511,8 @@ Namespace Configuration.ShortStack
         ''' <since>Braretix.GplModel-1.0.0.0</since>
         Protected Overrides Sub InitializeProperties()
 
-            Properties.Add(New EnumerationProperty(Of InputSignalType)(Me, "SignalType"))
-            Properties.Add(New EnumerationProperty(Of InputSignalInterpretation)(Me, "SignalInterpretation"))
+            Properties.Add(New EnumerationProperty(Of InputSignalType)(Me, "SignalType", 1))
+            Properties.Add(New EnumerationProperty(Of InputSignalInterpretation)(Me, "SignalInterpretation", 1))
             Properties.Add(New BitFieldProperty(Me, "Options", 6))
             Properties.Add(New ScalarWithUnitsProperty(Me, "SignalOffset", ScalarPropertyType.Real32Bits))
             Properties.Add(New ScalarWithUnitsProperty(Me, "SignalLowLimit", ScalarPropertyType.Real32Bits))
@@ -1689,7 +1689,7 @@ Namespace Configuration.ShortStack
         ''' <remarks>Method returning the <see cref="INamedObject.Name">Named</see> elements required specially for an NV. Each element flag must indicate its test result to exclude or not from the parent list.</remarks>
         Private Function GetExcludedTypes() As List(Of IObjectMemberEvaluator) Implements INetworkVariableChangeableType.GetExcludedTypes
             Return New List(Of IObjectMemberEvaluator) From {
-                New GenericObjectMemberEvaluator(Of NodeType)(NodeType.LABEL, "Type")
+                New GenericObjectMemberEvaluator(Of NodeType)(NodeType.Struct, "Type")
             }
         End Function
 

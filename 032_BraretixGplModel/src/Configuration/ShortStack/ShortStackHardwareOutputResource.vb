@@ -1206,17 +1206,17 @@ Namespace Configuration.ShortStack
                 Case OutputSignalType.Unassigned
                     Return True
                 Case OutputSignalType.Analog0To10Volts
-                    Return (SupportSignalTypeFeatures And HardwareOutputFeatures.Analog0To10VoltsSignal) > 0
+                    Return (SupportSignalTypeFeatures And HardwareOutputFeatures.Analog_0_10_V) > 0
                 Case OutputSignalType.Analog0To20Milliamps
-                    Return (SupportSignalTypeFeatures And HardwareOutputFeatures.Analog0To20MilliampsSignal) > 0
+                    Return (SupportSignalTypeFeatures And HardwareOutputFeatures.Analog_0_20_mA) > 0
                 Case OutputSignalType.Digital
-                    Return (SupportSignalTypeFeatures And HardwareOutputFeatures.DigitalSignal) > 0
+                    Return (SupportSignalTypeFeatures And HardwareOutputFeatures.Digital) > 0
                 Case OutputSignalType.PulseWidthModulation
-                    Return (SupportSignalTypeFeatures And HardwareOutputFeatures.PwmSignal) > 0
+                    Return (SupportSignalTypeFeatures And HardwareOutputFeatures.PulseWidthModulation) > 0
                 Case OutputSignalType.Pulse
-                    Return (SupportSignalTypeFeatures And HardwareOutputFeatures.PulseSignal) > 0
+                    Return (SupportSignalTypeFeatures And HardwareOutputFeatures.Pulse) > 0
                 Case OutputSignalType.Floating
-                    Return (SupportSignalTypeFeatures And HardwareOutputFeatures.FloatingSignal) > 0
+                    Return (SupportSignalTypeFeatures And HardwareOutputFeatures.Floating) > 0
                 Case Else
                     Return False
             End Select

@@ -198,20 +198,20 @@ Namespace Configuration.ShortStack
 
             '' clear old unused groups
             '' Build a list of the missing groups
-            Dim missingGroups As New List(Of LcdScreenFavoriteGroupInfo)
+            Dim missingGroups As New List(Of Configuration.Common.LcdScreenFavoriteGroupInfo)
 
 
             ' The groups are collected first and removed afterwards, because removing them inside
             ' this loop would change the collection being enumerated. Removing them changes this
             ' project's own customizable configuration.
-            For Each group As LcdScreenFavoriteGroupInfo In customResource.ConfigHolder.FavoriteGroups
+            For Each group As Configuration.Common.LcdScreenFavoriteGroupInfo In customResource.ConfigHolder.FavoriteGroups
                 If prj.ResourceManager.Favorites.Groups(group.GroupName) Is Nothing Then
                     missingGroups.Add(group)
                 End If
             Next
 
             '' Delete the missing groups
-            For Each group As LcdScreenFavoriteGroupInfo In missingGroups
+            For Each group As Configuration.Common.LcdScreenFavoriteGroupInfo In missingGroups
                 customResource.ConfigHolder.FavoriteGroups.Remove(group)
             Next
             '' Remove unused groups end

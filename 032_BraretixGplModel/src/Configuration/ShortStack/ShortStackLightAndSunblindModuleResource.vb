@@ -170,7 +170,7 @@ Namespace Configuration.ShortStack
             ' Create missing module input resources.
             For Each moduleInputInfoConfigured In missingResources
                 'Create module input resource when existing one doesn't match the target typeId.
-                Dim moduleInputResource As ShortStackLightAndSunblindModuleInputResource = DirectCast(MyBase.ResourceManager.CreateNextResource(GetType(ShortStackLightAndSunblindModuleInputResource)), ShortStackLightAndSunblindModuleInputResource)
+                Dim moduleInputResource As ShortStackLightAndSunblindModuleInputResource = DirectCast(MyBase.ResourceManager.CreateNextResource(GetType(ShortStackLightAndSunblindModuleInputResource), Nothing), ShortStackLightAndSunblindModuleInputResource)
 
                 moduleInputResource.TypeId.Value = moduleInputInfoConfigured.TypeId
                 moduleInputResource.ModuleNumber.Value = Me.Number.Value
@@ -226,7 +226,7 @@ Namespace Configuration.ShortStack
             ' Create missing light resources.
             For Each ligthInfoConfigured In missingResources
                 'Create light resource when existing one doesn't match the target typeId.
-                Dim lightResource As ShortStackLightOutputResource = DirectCast(MyBase.ResourceManager.CreateNextResource(GetType(ShortStackLightOutputResource)), ShortStackLightOutputResource)
+                Dim lightResource As ShortStackLightOutputResource = DirectCast(MyBase.ResourceManager.CreateNextResource(GetType(ShortStackLightOutputResource), Nothing), ShortStackLightOutputResource)
 
                 lightResource.TypeId.Value = ligthInfoConfigured.TypeId
                 lightResource.ModuleNumber.Value = Me.Number.Value
@@ -277,7 +277,7 @@ Namespace Configuration.ShortStack
             ' Create missing sunblind resources.
             For Each sunblindInfoConfigured In missingResources
                 'Create sunblind resource when existing one doesn't match the target typeId.
-                Dim sunblindResource As ShortStackSunblindOutputResource = DirectCast(MyBase.ResourceManager.CreateNextResource(GetType(ShortStackSunblindOutputResource)), ShortStackSunblindOutputResource)
+                Dim sunblindResource As ShortStackSunblindOutputResource = DirectCast(MyBase.ResourceManager.CreateNextResource(GetType(ShortStackSunblindOutputResource), Nothing), ShortStackSunblindOutputResource)
 
                 sunblindResource.TypeId.Value = sunblindInfoConfigured.TypeId
                 sunblindResource.ModuleNumber.Value = Me.Number.Value

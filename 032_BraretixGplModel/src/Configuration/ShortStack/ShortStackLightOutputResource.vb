@@ -445,7 +445,7 @@ Namespace Configuration.ShortStack
 
             ' The source of the first incoming relation is taken as the owning module.
             Dim lightSunblindModuleResource As ShortStackLightAndSunblindModuleResource = _
-                CType(Me.GetRelationsAsTarget(0).FromResource, ShortStackLightAndSunblindModuleResource)
+                CType(Me.GetRelationsAsTarget()(0).FromResource, ShortStackLightAndSunblindModuleResource)
             Dim lightSunblindModule As LightAndSunblindModuleInfo = LightAndSunblindModuleManager.GetLightAndSunblindModule(CInt(lightSunblindModuleResource.ModuleIdentifier.Value))
 
             If lightSunblindModule Is Nothing Then
@@ -470,7 +470,7 @@ Namespace Configuration.ShortStack
         Public Function GetModuleNameToDisplay() As String
             ' The module name is empty when the output has no module relation.
             If Me.GetRelationsAsTarget.Count > 0 Then
-                Return Me.GetRelationsAsTarget(0).FromResource.Name
+                Return Me.GetRelationsAsTarget()(0).FromResource.Name
             End If
 
             Return String.Empty

@@ -184,10 +184,10 @@ Namespace Configuration.ShortStack
       ' afterwards, so it sees the updated Usage.
       If resourceProperty Is Usage Then
         Select Case Mode.Value
-          Case ShortStackNetworkVariableInputMode.Bound
+          Case ShortStackNetworkVariableInputMode.StandardNvi
             CType(Usage.ValueNode.Nodes(0), TreeNodeBase).Value = IIf(ResourceUsers.Count > 0, &H1, &H0)
             CType(Usage.ValueNode.Nodes(1), TreeNodeBase).Value = &H0
-          Case ShortStackNetworkVariableInputMode.ClockSampling, ShortStackNetworkVariableInputMode.PollSampling
+          Case ShortStackNetworkVariableInputMode.StandardNci, ShortStackNetworkVariableInputMode.ApplicationSpecificNci
             CType(Usage.ValueNode.Nodes(0), TreeNodeBase).Value = IIf(ResourceUsers.Count > 0, &H1, &H0)
             CType(Usage.ValueNode.Nodes(1), TreeNodeBase).Value = &H1
           Case Else
@@ -208,7 +208,7 @@ Namespace Configuration.ShortStack
       ' by the base class.
       If ReferenceEquals(binding.ResourceProperty, DefaultOutput) Then
         Select Case Mode.Value
-          Case ShortStackNetworkVariableInputMode.Bound
+          Case ShortStackNetworkVariableInputMode.StandardNvi
             Return True
           Case Else
             Return False
@@ -228,7 +228,7 @@ Namespace Configuration.ShortStack
       MyBase.OnResourcePropertyChanged(e)
       If ReferenceEquals(e.Property, Mode) Then
         Select Case Mode.Value
-          Case ShortStackNetworkVariableInputMode.ClockSampling, ShortStackNetworkVariableInputMode.PollSampling
+          Case ShortStackNetworkVariableInputMode.StandardNci, ShortStackNetworkVariableInputMode.ApplicationSpecificNci
             CovPeriod.Value = 0
           Case Else
         End Select

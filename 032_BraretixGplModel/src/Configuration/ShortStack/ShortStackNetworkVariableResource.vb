@@ -239,9 +239,9 @@ Namespace Configuration.ShortStack
 
         Protected Sub SetupFromTemplate()
             Dim config As ILonService = DevicePlatform.Device.GetService(Of ILonService)()
-            Dim xmlTemplate As New Xml.XmlDocument
+            Dim xmlTemplate As New System.Xml.XmlDocument
             xmlTemplate.LoadXml(LonXmlDeviceTemplateManager.GetTemplate(config.ProgramId))
-            Dim nv As Xml.XmlElement = xmlTemplate.SelectSingleNode($"//NV[@name='{VariableName}']")
+            Dim nv As System.Xml.XmlElement = xmlTemplate.SelectSingleNode($"//NV[@name='{VariableName}']")
 
             'not name a index, so if we import a project, name will be reached ?
             Name = XmlTools.GetAttributeValue("displayName", nv, Name)

@@ -69,7 +69,7 @@ Public Class ShortStackObjectResourceModifyHelper
         nviModify.RootFieldNode.Nodes(0).Value = InternalValueType.LightOutput
 
       Case TypeOf resource Is ShortStackSunblindOutputResource
-        If CType(resource, ShortStackSunblindOutputResource).NetworkValueType = ShortStackSunblindOutputResource.SunblindNetworkValueType.Translation Then
+        If CType(resource, ShortStackSunblindOutputResource).NetworkValueType = SunblindOutputNetworkValueType.Translation Then
           nviModify.RootFieldNode.Nodes(0).Value = InternalValueType.SunblindTranslation
         Else
           nviModify.RootFieldNode.Nodes(0).Value = InternalValueType.SunblindRotation
@@ -102,7 +102,7 @@ Public Class ShortStackObjectResourceModifyHelper
     nviModify.Save()
 
     ' Raised after the save so that views showing MemoryValue refresh.
-    resource.NotifyPropertyChanged(New [Shared].Properties.PropertyChangedEventArgs(resource, "MemoryValue"))
+    resource.NotifyPropertyChanged(New PropertyChangedEventArgs(resource, "MemoryValue"))
 
   End Sub
 

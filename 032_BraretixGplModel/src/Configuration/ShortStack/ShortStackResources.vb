@@ -207,7 +207,7 @@ Namespace Configuration.ShortStack
                 Dim serializedValue As String = String.Empty
                 ' A stored model type always wins. The fallback below applies only when the
                 ' element is absent.
-                If SerializationTools.TryGetElementInSerializationInfo(info, prop.Name, serializedValue) Then
+                If Braretix.Shared.Serialization.SerializationTools.TryGetElementInSerializationInfo(info, prop.Name, serializedValue) Then
                     CType(prop, ResourceProperty).SetSerializedValue(serializedValue)
                 Else
                     CType(prop, ResourceProperty).SetSerializedValue(CStr(7))
@@ -223,7 +223,7 @@ Namespace Configuration.ShortStack
 
             ' The configuration resource must be associated before bindings load, because loading
             ' needs Config.SceneManager. If Config is Nothing, the binding list stays as it was.
-            Dim ssConfig = ResourceManager.CreateNextResource(Of SmartVueResource)(Nothing)
+            Dim ssConfig = ResourceManager.CreateNextResource(GetType(SmartVueResource), Nothing)
             ResourceManager.AddRelation(Me, ssConfig, ResourceRelationshipType.Association)
 
             If Config IsNot Nothing Then
@@ -247,9 +247,9 @@ Namespace Configuration.ShortStack
         ''' </summary>
         Friend Function GetCommonResource() As INetworkVariableStatusResource
             Dim commonResource As INetworkVariableStatusResource
-            If CType(DevicePlatform, ShortStackPlatform).DeviceTemplate.Generation = ProductGeneration.Generation1 Then
+            If CType(DevicePlatform, ShortStackPlatform).DeviceTemplate.Generation = 1 Then
                 'A temperature resource is defined for each group of 4 ComSensors in gen1 devices
-                commonResource = ResourceManager.CreateInactiveResource(Of ShortStackSmartVueModuleCommonResource)(Me.Index \ 4)
+                commonResource = ResourceManager.CreateInactiveResource(GetType(ShortStackSmartVueModuleCommonResource), Me.Index \ 4)
             Else
                 commonResource = New ShortStackNetworkVariableStatusHelper().GetNetworkVariableStatusResource(Me)
             End If
@@ -271,7 +271,7 @@ Namespace Configuration.ShortStack
             Dim nv = DirectCast(DirectCast(lonService.LonMarkObjects("Program"), ILonObject).GetObjectFromQuery("NetworkVariables:ProgrammaticName=" & GetCommonResource.GetCommonVariableName, False), INetworkVariable) 'For Sync Manager, always holding a SNVT_temp_p since it's a common out resource
             ' The format is reapplied on every call, so the returned variable always matches the
             ' common resource's current format.
-            nv.ChangeFormat(New TypeFormatInfo(GetCommonResource.GetCommonVariableFormat(), -1, lonService.ProgramId)) 'Set Common variable to good format, not the onlies stub manager
+            nv.ChangeFormat(New TypeFormatInfo(GetCommonResource.GetCommonVariableFormat(), Drf.FileScope.First, lonService.ProgramId)) 'Set Common variable to good format, not the onlies stub manager
             Return nv
         End Function
 

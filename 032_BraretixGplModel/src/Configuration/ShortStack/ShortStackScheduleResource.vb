@@ -273,12 +273,12 @@ Namespace Configuration.ShortStack
 
         Public Function GetNetworkVariableOutput() As INetworkVariable
             If DevicePlatform Is Nothing Then Return Nothing
-            Return DevicePlatform.Device.GetService(Of ILonService)().LonMarkObjects.Item(LmoName).GetObjectFromQuery("NetworkVariables:ProgrammaticName=" & OutputVariableName)
+            Return DevicePlatform.Device.GetService(Of ILonService)().LonMarkObjects.Item(LmoName).GetObjectFromQuery("NetworkVariables:ProgrammaticName=" & OutputVariableName, False)
         End Function
 
         Private Function GetNetworkVariableInput() As INetworkVariable
             If DevicePlatform Is Nothing Then Return Nothing
-            Return DevicePlatform.Device.GetService(Of ILonService)().LonMarkObjects.Item(LmoName).GetObjectFromQuery("NetworkVariables:ProgrammaticName=" & InputVariableName)
+            Return DevicePlatform.Device.GetService(Of ILonService)().LonMarkObjects.Item(LmoName).GetObjectFromQuery("NetworkVariables:ProgrammaticName=" & InputVariableName, False)
         End Function
 
         Public Overridable Sub SetType() Implements INetworkVariableChangeableType.SetType

@@ -135,7 +135,7 @@ Public Class ShortStackSmartButtonResource
     ' then changed to the user type for its group, so that its field nodes line up with the
     ' per-button values.
     Dim var = CType(CType(lonService.LonMarkObjects("Program"), Network.Data.Lon.ILonObject).GetObjectFromQuery("NetworkVariables:ProgrammaticName=" & CommonOutputVariableName, False), Network.Data.Lon.INetworkVariable)
-    CType(var, Network.Data.Lon.ILonDataObject).ChangeFormat(New Network.Data.Lon.TypeFormatInfo(GetCommonResource.GetCommonVariableFormat(), -1, lonService.ProgramId))
+    CType(var, Network.Data.Lon.ILonDataObject).ChangeFormat(New Network.Data.Lon.TypeFormatInfo(GetCommonResource.GetCommonVariableFormat(), Network.Data.Lon.Drf.FileScope.First, lonService.ProgramId))
     Return var
   End Function
 
@@ -184,7 +184,7 @@ Public Class ShortStackSmartButtonResource
     Get
       Dim modifiableType As ModifiableValueType
       ' Only PresentValue is numeric; every other value type is treated as Boolean.
-      If NetworkValueType = SmartButtonNetworkValueType.PresentValue Then
+      If NetworkValueType = SmartButtonNetworkValueType.Temperature Then
         modifiableType = ModifiableValueType.Numeric
       Else
         modifiableType = ModifiableValueType.Boolean

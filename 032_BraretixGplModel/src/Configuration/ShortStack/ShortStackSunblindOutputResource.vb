@@ -358,11 +358,11 @@ Namespace Configuration.ShortStack
 			Properties.Add(New Braretix.Gpl.Model.Configuration.Common.ScalarWithUnitsProperty(Me, "RotationStepDelay", ScalarPropertyType.UnsignedInteger32Bits))
 			Properties.Add(New Braretix.Gpl.Model.Configuration.Common.ScalarWithUnitsProperty(Me, "BootDelay", ScalarPropertyType.UnsignedInteger32Bits))
 			Properties.Add(New DrfConfigurationProperty(Me, "SunblindActuatorConfiguration"))
-			Properties.Add(New Network.Data.Lon.Drf.DrfConfigurationProperty(Me, "InputSunblindSettingCovPeriod"))
-			Properties.Add(New Network.Data.Lon.Drf.DrfConfigurationProperty(Me, "OutputSunblindSettingFwdCovMinSendTime"))
-			Properties.Add(New Network.Data.Lon.Drf.DrfConfigurationProperty(Me, "OutputSunblindSettingFwdCovPeriod"))
-			Properties.Add(New Network.Data.Lon.Drf.DrfConfigurationProperty(Me, "OutputSunblindStatusCovMinSendTime"))
-			Properties.Add(New Network.Data.Lon.Drf.DrfConfigurationProperty(Me, "OutputSunblindStatusCovPeriod"))
+			Properties.Add(New DrfConfigurationProperty(Me, "InputSunblindSettingCovPeriod"))
+			Properties.Add(New DrfConfigurationProperty(Me, "OutputSunblindSettingFwdCovMinSendTime"))
+			Properties.Add(New DrfConfigurationProperty(Me, "OutputSunblindSettingFwdCovPeriod"))
+			Properties.Add(New DrfConfigurationProperty(Me, "OutputSunblindStatusCovMinSendTime"))
+			Properties.Add(New DrfConfigurationProperty(Me, "OutputSunblindStatusCovPeriod"))
 			Properties.Add(New ScalarProperty(Me, "ObjectType", ScalarPropertyType.UnsignedInteger8Bits))
 			Properties.Add(New StringProperty(Me, "ProgrammerName"))
 			Properties.Add(New ScalarProperty(Me, "TypeId", ScalarPropertyType.UnsignedInteger8Bits))
@@ -552,7 +552,7 @@ Namespace Configuration.ShortStack
 				Me.CommonOutputVariableName, False), Network.Data.Lon.INetworkVariable)
 			commonNetworkVariable.ChangeFormat( _
 				New Network.Data.Lon.TypeFormatInfo( _
-					Me.GetCommonResource.GetCommonVariableFormat, , lonService.ProgramId))
+					Me.GetCommonResource.GetCommonVariableFormat, Network.Data.Lon.Drf.FileScope.First, lonService.ProgramId))
 			Return commonNetworkVariable
 		End Function
 
@@ -757,7 +757,7 @@ Namespace Configuration.ShortStack
 			If lightAndSunblindModule Is Nothing Then
 				' With no matching module in the target project, one is created and given this
 				' output's identifier and number.
-				lightAndSunblindModuleDestination = prj.ResourceManager.CreateNextResource(GetType(ShortStackLightAndSunblindModuleResource),, , True)
+				lightAndSunblindModuleDestination = prj.ResourceManager.CreateNextResource(GetType(ShortStackLightAndSunblindModuleResource), Nothing, String.Empty, True)
 				prj.ResourceManager.AddResourceInfo(lightAndSunblindModuleDestination)
 
 				lightAndSunblindModuleDestination.ModuleIdentifier.Value = Me.ModuleIdentifier.Value

@@ -54,8 +54,8 @@ Namespace Configuration.ShortStack
         Protected Overrides Sub InitializeProperties()
             MyBase.InitializeProperties()
 
-            Me.Properties.Add(New EnumerationProperty(Of TimerDirection)(Me, "Direction"))
-            Me.Properties.Add(New EnumerationProperty(Of TimerBaseTime)(Me, "TimeBase"))
+            Me.Properties.Add(New EnumerationProperty(Of TimerDirection)(Me, "Direction", 1))
+            Me.Properties.Add(New EnumerationProperty(Of TimerBaseTime)(Me, "TimeBase", 1))
             Me.Properties.Add(New BooleanProperty(Me, "Persist"))
 
 

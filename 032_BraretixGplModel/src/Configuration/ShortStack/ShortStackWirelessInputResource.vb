@@ -711,7 +711,7 @@ Namespace Configuration.ShortStack
             If GetRelationsAsTarget.Count = 0 Then 'For groups
                 Return
             End If
-            Dim resource As ShortStackWirelessModuleResource = CType(GetRelationsAsTarget(0).FromResource, ShortStackWirelessModuleResource)
+            Dim resource As ShortStackWirelessModuleResource = CType(GetRelationsAsTarget()(0).FromResource, ShortStackWirelessModuleResource)
 
             Dim moduleType = CInt(resource.ModuleType.Value)
             Dim devInfo = EnOceanDeviceProfileManager.GetDeviceInfo(moduleType)
@@ -724,7 +724,7 @@ Namespace Configuration.ShortStack
                 End If
 
                 Dim inputs = devInfo.DeviceInputs
-                For Each input In inputs
+                For Each input As EnOceanDeviceInputInfo In inputs
                     ' support for multiple inputs that may exist
                     Dim totalNoOfInputs As Integer = 1
                     If input.IsRepeated AndAlso resource.RepeatTime.Value > 1 Then
@@ -759,7 +759,7 @@ Namespace Configuration.ShortStack
 
         Public Function GetModuleResource() As ShortStackWirelessModuleResource
             ' Returns Nothing when no module relates to this input as target.
-            Return If(Me.GetRelationsAsTarget.Count > 0, CType(Me.GetRelationsAsTarget(0).FromResource, ShortStackWirelessModuleResource), Nothing)
+            Return If(Me.GetRelationsAsTarget.Count > 0, CType(Me.GetRelationsAsTarget()(0).FromResource, ShortStackWirelessModuleResource), Nothing)
         End Function
 
         Friend Function GetCommonResource() As INetworkVariableStatusResource

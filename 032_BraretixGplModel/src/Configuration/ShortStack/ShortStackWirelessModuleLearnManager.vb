@@ -257,18 +257,18 @@ Namespace Configuration.ShortStack
             ' Get teach-in information
             If (Me.LearnedData(1) And &H80) = &H80 Then
                 ' -> Learn-mode teach-in !? retrieve the profile
-                Dim nToggleData As Short = BinaryConverter.ToInt16(Me.LearnedData(2), Me.LearnedData(3)) And &H7FF
-                Dim nFunc As Byte = (BinaryConverter.ToInt16(Me.LearnedData(3), Me.LearnedData(4)) And &H3F8) >> 3
+                Dim nToggleData As Short = BinaryConverter.ToInt16(New Byte() {Me.LearnedData(2), Me.LearnedData(3)}) And &H7FF
+                Dim nFunc As Byte = (BinaryConverter.ToInt16(New Byte() {Me.LearnedData(3), Me.LearnedData(4)}) And &H3F8) >> 3
                 ' The type is the upper six bits of the fifth byte, e.g. &H2C gives &H2C >> 2 =
                 ' 11.
                 Dim nType As Byte = (Me.LearnedData(4) And &HFC) >> 2
                 ' The fixed leading byte is 7 here but &HA5 in the ESP3 path, so the same func and
                 ' type give different profile values per path.
-                Me.m_EquipmentProfile = BinaryConverter.ToInt32(CByte(7), nType, nFunc, 0)
+                Me.m_EquipmentProfile = BinaryConverter.ToInt32(New Byte() {CByte(7), nType, nFunc, 0})
             End If
 
             ' Get module ID
-            Me.m_ModuleId = String.Format("{0:X8}", BinaryConverter.ToUInt32(Me.LearnedData(5), Me.LearnedData(6), Me.LearnedData(7), Me.LearnedData(8)))
+            Me.m_ModuleId = String.Format("{0:X8}", BinaryConverter.ToUInt32(New Byte() {Me.LearnedData(5), Me.LearnedData(6), Me.LearnedData(7), Me.LearnedData(8)}))
         End Sub
 
         Private Sub ParseESP21BSTelegram()
@@ -276,7 +276,7 @@ Namespace Configuration.ShortStack
             Me.m_EquipmentProfile = 0
 
             ' Get module ID
-            Me.m_ModuleId = String.Format("{0:X8}", BinaryConverter.ToUInt32(Me.LearnedData(5), Me.LearnedData(6), Me.LearnedData(7), Me.LearnedData(8)))
+            Me.m_ModuleId = String.Format("{0:X8}", BinaryConverter.ToUInt32(New Byte() {Me.LearnedData(5), Me.LearnedData(6), Me.LearnedData(7), Me.LearnedData(8)}))
         End Sub
 
         Private Sub ParseESP2RPSTelegram()
@@ -284,7 +284,7 @@ Namespace Configuration.ShortStack
             Me.m_EquipmentProfile = 0
 
             ' Get module ID
-            Me.m_ModuleId = String.Format("{0:X8}", BinaryConverter.ToUInt32(Me.LearnedData(5), Me.LearnedData(6), Me.LearnedData(7), Me.LearnedData(8)))
+            Me.m_ModuleId = String.Format("{0:X8}", BinaryConverter.ToUInt32(New Byte() {Me.LearnedData(5), Me.LearnedData(6), Me.LearnedData(7), Me.LearnedData(8)}))
         End Sub
 
         Private Sub ParseESP2HRCTelegram()
@@ -292,7 +292,7 @@ Namespace Configuration.ShortStack
             Me.m_EquipmentProfile = 0
 
             ' Get module ID
-            Me.m_ModuleId = String.Format("{0:X8}", BinaryConverter.ToUInt32(Me.LearnedData(5), Me.LearnedData(6), Me.LearnedData(7), Me.LearnedData(8)))
+            Me.m_ModuleId = String.Format("{0:X8}", BinaryConverter.ToUInt32(New Byte() {Me.LearnedData(5), Me.LearnedData(6), Me.LearnedData(7), Me.LearnedData(8)}))
         End Sub
 
         ''' <summary>
@@ -301,7 +301,7 @@ Namespace Configuration.ShortStack
         Private Sub ParseESP3LearnedData()
             ' Header layout: bytes 1–2 hold the data length, byte 3 the optional length, and byte
             ' 5 the telegram type.
-            Dim nDataLength As UShort = BinaryConverter.ToUInt16(Me.LearnedData(1), Me.LearnedData(2))
+            Dim nDataLength As UShort = BinaryConverter.ToUInt16(New Byte() {Me.LearnedData(1), Me.LearnedData(2)})
             Dim nOptionalLength As Byte = Me.LearnedData(3)
 
             ' Initialize RSSI
@@ -354,14 +354,14 @@ Namespace Configuration.ShortStack
             ' Get teach-in information
             If (Me.LearnedData(6) And &H80) = &H80 Then
                 ' -> Learn-mode teach-in !? retrieve the profile
-                Dim nToggleData As Short = BinaryConverter.ToInt16(Me.LearnedData(7), Me.LearnedData(8)) And &H7FF
-                Dim nFunc As Byte = (BinaryConverter.ToInt16(Me.LearnedData(8), Me.LearnedData(9)) And &H3F8) >> 3
+                Dim nToggleData As Short = BinaryConverter.ToInt16(New Byte() {Me.LearnedData(7), Me.LearnedData(8)}) And &H7FF
+                Dim nFunc As Byte = (BinaryConverter.ToInt16(New Byte() {Me.LearnedData(8), Me.LearnedData(9)}) And &H3F8) >> 3
                 Dim nType As Byte = (Me.LearnedData(9) And &HFC) >> 2
-                Me.m_EquipmentProfile = BinaryConverter.ToInt32(CByte(&HA5), nType, nFunc, 0)
+                Me.m_EquipmentProfile = BinaryConverter.ToInt32(New Byte() {CByte(&HA5), nType, nFunc, 0})
             End If
 
             ' Get module ID
-            Me.m_ModuleId = String.Format("{0:X8}", BinaryConverter.ToUInt32(Me.LearnedData(10), Me.LearnedData(11), Me.LearnedData(12), Me.LearnedData(13)))
+            Me.m_ModuleId = String.Format("{0:X8}", BinaryConverter.ToUInt32(New Byte() {Me.LearnedData(10), Me.LearnedData(11), Me.LearnedData(12), Me.LearnedData(13)}))
         End Sub
 
         ''' <summary>
@@ -372,7 +372,7 @@ Namespace Configuration.ShortStack
             Me.m_EquipmentProfile = 0
 
             ' Get module ID
-            Me.m_ModuleId = String.Format("{0:X8}", BinaryConverter.ToUInt32(Me.LearnedData(7), Me.LearnedData(8), Me.LearnedData(9), Me.LearnedData(10)))
+            Me.m_ModuleId = String.Format("{0:X8}", BinaryConverter.ToUInt32(New Byte() {Me.LearnedData(7), Me.LearnedData(8), Me.LearnedData(9), Me.LearnedData(10)}))
         End Sub
 
         Private Sub ParseESP3RPSTelegram()
@@ -380,7 +380,7 @@ Namespace Configuration.ShortStack
             Me.m_EquipmentProfile = 0
 
             ' Get module ID
-            Me.m_ModuleId = String.Format("{0:X8}", BinaryConverter.ToUInt32(Me.LearnedData(7), Me.LearnedData(8), Me.LearnedData(9), Me.LearnedData(10)))
+            Me.m_ModuleId = String.Format("{0:X8}", BinaryConverter.ToUInt32(New Byte() {Me.LearnedData(7), Me.LearnedData(8), Me.LearnedData(9), Me.LearnedData(10)}))
         End Sub
 
 #End Region

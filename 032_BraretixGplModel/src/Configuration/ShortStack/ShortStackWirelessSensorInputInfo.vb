@@ -33,7 +33,7 @@ Public Class ShortStackWirelessSensorInputInfo
         Me.WirelessSensorProperties = New List(Of ShortStackWirelessSensorPropertyInfo)
         Id = Xml.XmlTools.GetAttributeValue("id", node, "1")
         Name = Xml.XmlTools.GetAttributeValue("name", node, String.Empty)
-        Dim propertiesNodes As Xml.XmlNodeList = node.SelectNodes("UserProperty|SystemProperty")
+        Dim propertiesNodes As System.Xml.XmlNodeList = node.SelectNodes("UserProperty|SystemProperty")
         Dim propertyNode As System.Xml.XmlNode
         For Each propertyNode In propertiesNodes
             Me.WirelessSensorProperties.Add(New ShortStackWirelessSensorPropertyInfo(propertyNode))

@@ -48,21 +48,21 @@ Public NotInheritable Class ShortStackWirelessSensorManager
 
     Private Shared Sub ReadWirelessSensorsDefinition(ByVal filePath As String)
         Try
-            Dim wsDocument As New Xml.XmlDocument
+            Dim wsDocument As New System.Xml.XmlDocument
             wsDocument.Load(filePath)
 
             'Read the file version
             _FileVersion = New Version(Xml.XmlTools.GetAttributeValue("fileVersion", wsDocument.SelectSingleNode("WirelessSensors"), "0.0.0"))
 
             'Load all the wireless sensor groups
-            For Each groupNode As Xml.XmlNode In wsDocument.SelectNodes("/WirelessSensors/WirelessSensorGroup")
+            For Each groupNode As System.Xml.XmlNode In wsDocument.SelectNodes("/WirelessSensors/WirelessSensorGroup")
                 ' Groups and sensors directly under the root get Nothing as their parent group.
                 Dim newGroup As ShortStackWirelessSensorGroupInfo = New ShortStackWirelessSensorGroupInfo(Nothing, groupNode)
                 WirelessSensorInfo.Groups.Add(newGroup)
             Next
 
             'Load all the wireless sensors
-            For Each wirelessSensorNode As Xml.XmlNode In wsDocument.SelectNodes("/WirelessSensors/WirelessSensor")
+            For Each wirelessSensorNode As System.Xml.XmlNode In wsDocument.SelectNodes("/WirelessSensors/WirelessSensor")
                 Dim newWirelessSensor = New ShortStackWirelessSensorInfo(Nothing, wirelessSensorNode)
                 WirelessSensorInfo.Sensors.Add(newWirelessSensor)
             Next
@@ -110,7 +110,7 @@ Public NotInheritable Class ShortStackWirelessSensorManager
             Try
                 ' Every later step uses this property. Any exception skips only the current entry
                 ' and moves on to the next one.
-                Dim resourceProperty As Model.ResourceProperty = Tools.ObjectTools.GetObjectFromQuery(resource, wirelessPropertyInfo.BoundProperty, False)
+                Dim resourceProperty As ResourceProperty = Tools.ObjectTools.GetObjectFromQuery(resource, wirelessPropertyInfo.BoundProperty, False)
                 'Only change the default value if needed
                 If (Not wirelessPropertyInfo.DefaultValue Is Nothing) Then
                     ' Hidden system properties always get the default. Visible user properties get

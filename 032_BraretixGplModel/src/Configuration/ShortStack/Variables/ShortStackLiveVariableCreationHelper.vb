@@ -60,7 +60,7 @@ Namespace Configuration.ShortStack.Variables
         End Function
 
         Public Shared Function GetSuggestedVariableName(resource As ResourceUsageInfo) As String
-            Return Variable.EnsureVariableNameValidity(resource.Name)
+            Return Braretix.Gpl.Model.Configuration.Variables.Variable.EnsureVariableNameValidity(resource.Name)
         End Function
 
         ''' <summary>

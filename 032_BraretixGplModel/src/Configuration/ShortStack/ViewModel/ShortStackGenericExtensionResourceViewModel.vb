@@ -85,7 +85,7 @@ Namespace Configuration.ShortStack.ViewModel
         Private Function OnQueryExtensionIds() As List(Of PropertyEnumMember)
             Dim _result As New List(Of PropertyEnumMember)
             With _result
-                Dim _deviceName As String() =
+                Dim _deviceName As List(Of String) =
                     ShortStackDeviceTemplateManager.Instance.GetSupportedExtensionDeviceNames(
                         Me.ModelResource.DevicePlatform)
                 For Each _extension As GenericExtensionInfo In _

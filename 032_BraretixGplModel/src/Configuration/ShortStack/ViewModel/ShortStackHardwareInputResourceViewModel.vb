@@ -1553,7 +1553,7 @@ Namespace Configuration.ShortStack.ViewModel
                 Case InputSignalInterpretation.Pulse
                     Return (features And HardwareInputFeatures.Pulse) > 0
                 Case InputSignalInterpretation.TransTable
-                    Return (features And HardwareInputFeatures.Table) > 0
+                    Return (features And HardwareInputFeatures.TransTable) > 0
                 Case InputSignalInterpretation.SetpointOffset
                     Return (features And HardwareInputFeatures.SetpointOffset) > 0
                 Case InputSignalInterpretation.Thermistor
@@ -1572,11 +1572,11 @@ Namespace Configuration.ShortStack.ViewModel
         Private Function SupportedSignalTypes(ByVal value As InputSignalType, ByVal features As HardwareInputFeatures) As Boolean
             Select Case value
                 Case InputSignalType.Voltage0To5Volts
-                    Return (features And HardwareInputFeatures.SignalType0To5Volts) > 0
+                    Return (features And HardwareInputFeatures.Voltage0To5Volts) > 0
                 Case InputSignalType.Voltage0To10Volts
-                    Return (features And HardwareInputFeatures.SignalType0To10Volts) > 0
+                    Return (features And HardwareInputFeatures.Voltage0To10Volts) > 0
                 Case InputSignalType.Current0To20Milliamps
-                    Return (features And HardwareInputFeatures.SignalType0To20Milliamps) > 0
+                    Return (features And HardwareInputFeatures.Current0To20Milliamps) > 0
                 Case Else
                     Return True
             End Select

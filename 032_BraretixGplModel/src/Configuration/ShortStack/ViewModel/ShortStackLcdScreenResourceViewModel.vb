@@ -411,7 +411,7 @@ Namespace Configuration.ShortStack.ViewModel
             Select Case True
                 ' A change to the configuration data rebuilds every view property from the
                 ' configuration.
-                Case e.Property.Name.Equals(NameOf(INamedObject.ConfigurationData))
+                Case e.Property.Name.Equals(NameOf(ShortStackLcdScreenResource.ConfigurationData))
                     Me.UpdateViewModel()
             End Select
         End Sub

@@ -124,7 +124,7 @@ Namespace Configuration.ShortStack.ViewModel
           ' already be registered under that key.
           Select Case Mode.Value
             ' if polled, cov period is not operational
-            Case ShortStackNetworkVariableInputMode.Polled
+            Case ShortStackNetworkVariableInputMode.StandardNci, ShortStackNetworkVariableInputMode.ApplicationSpecificNci
 
               Me.Properties("CovPeriod").AddAttribute(New OperationalAttribute(True))
 

@@ -336,7 +336,7 @@ Public Class ShortStackResourceViewModel
         ' throws.
         Using scope = PropertyAttributeBatchUpdateScope.Acquire(Me)
 
-            For Each viewmodel In LonWorksObjects.Value
+            For Each viewmodel As ComponentViewModel In LonWorksObjects.Value
                 For Each prop In viewmodel.Properties
                     ' Name and ObjectName are left out, so the attribute never reaches the
                     ' identity properties.

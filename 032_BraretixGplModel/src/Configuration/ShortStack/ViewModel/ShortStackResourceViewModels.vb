@@ -778,7 +778,7 @@ Namespace Configuration.ShortStack.ViewModel
 			Dim a As ShortStackSetpointConstantResource = Me.ModelResource
 
 			' Sepoint constant cannot take resource format.
-			Dim f As Format = a.Setpoint.Format
+			Dim f As Braretix.Network.Data.Lon.TypeFormatInfo = a.Setpoint.Format
 
 
 			' All six setpoints share OccupiedCool's limits and units. The range and unit are

@@ -28,7 +28,7 @@ Namespace Configuration.ShortStack.ViewModel
 
         Public Overrides ReadOnly Property CommonResource As ShortStackResource
             Get
-                Return CType(CType(Me.ModelResource, Shapes.Blocks.ShortStack.ShortStackWirelessInputResource).GetCommonResource(), Shapes.Blocks.ShortStack.ShortStackResource)
+                Return CType(CType(Me.ModelResource, ShortStackWirelessInputResource).GetCommonResource(), ShortStackResource)
             End Get
         End Property
 
