@@ -13,6 +13,10 @@ Namespace Lon
         ''' </summary>
         ReadOnly Property Type As TypeFormatInfo
         ''' <summary>
+        ''' Gets whether the variable is bound to other network variables.
+        ''' </summary>
+        ReadOnly Property IsBound As Boolean
+        ''' <summary>
         ''' Gets the direction of the variable.
         ''' </summary>
         ReadOnly Property Direction As NetworkVariableDirection
@@ -20,10 +24,6 @@ Namespace Lon
         ''' Gets the LonMark object that holds the variable.
         ''' </summary>
         ReadOnly Property LonMarkObject As ILonMarkObject
-        ''' <summary>
-        ''' Gets whether the variable is bound to other network variables.
-        ''' </summary>
-        ReadOnly Property IsBound As Boolean
 #End Region
 
 #Region "Methods"
