@@ -45,6 +45,7 @@ Namespace Units
         Minutes = 72
         Seconds = 73
         Second = 73
+        HundredthsSeconds = 158
         MetersPerSecond = 74
         KilometersPerHour = 75
         MilesPerHour = 78
@@ -57,7 +58,6 @@ Namespace Units
         Percent = 98
         DeltaDegreesFahrenheit = 120
         DeltaDegreesKelvin = 121
-        HundredthsSeconds = 158
         Milliseconds = 159
         KilogramsPerCubicMeter = 186
 
