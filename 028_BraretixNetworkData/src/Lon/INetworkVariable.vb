@@ -13,10 +13,6 @@ Namespace Lon
         ''' </summary>
         ReadOnly Property Type As TypeFormatInfo
         ''' <summary>
-        ''' Gets whether the variable is bound to other network variables.
-        ''' </summary>
-        ReadOnly Property IsBound As Boolean
-        ''' <summary>
         ''' Gets the direction of the variable.
         ''' </summary>
         ReadOnly Property Direction As NetworkVariableDirection
