@@ -46,6 +46,7 @@ Namespace Units
         Minutes = 72
         Seconds = 73
         Second = 73
+        HundredthsSeconds = 158
         MetersPerSecond = 74
         KilometersPerHour = 75
         MilesPerHour = 78

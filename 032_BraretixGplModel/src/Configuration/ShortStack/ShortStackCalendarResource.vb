@@ -119,7 +119,7 @@ Namespace Configuration.ShortStack
         ' The change event and the project-change notice fire only when the type actually differs.
         ' A clone is stored rather than the caller's instance.
         If (m_Type <> value) Then
-          Dim e As New Braretix.Shared.Properties.PropertyChangedEventArgs(Me, "Type", m_Type, value)
+          Dim e As New Braretix.Gpl.Model.PropertyChangedEventArgs(Me, "Type", m_Type, value)
           m_Type = value.Clone()
           OnPropertyChanged(e)
 
@@ -141,7 +141,7 @@ Namespace Configuration.ShortStack
       Set(ByVal value As TypeFormatInfo)
         ' There is no equality check, so every assignment raises a change event. DefaultOutput
         ' takes a clone, so the default value is encoded in the same format as the variable.
-        Dim e As New Braretix.Shared.Properties.PropertyChangedEventArgs(Me, "Format", m_Format, value)
+        Dim e As New Braretix.Gpl.Model.PropertyChangedEventArgs(Me, "Format", m_Format, value)
         m_Format = value
         DefaultOutput.Format = value.Clone()
 
@@ -315,7 +315,7 @@ Namespace Configuration.ShortStack
         ' The type is changed only when virtual editing is supported or the device is offline with
         ' an image. A bound variable keeps its type. In every other case the call returns
         ' silently.
-        If service.IsFeatureSupported(ServerFeature.VirtualNetworkEditing) OrElse service.State = DeviceState.OfflineWithImage Then
+        If service.IsFeatureSupported(ServerFeature.NetworkVariableChangeTypeOffline) OrElse service.State = DeviceState.OfflineWithImage Then
 
           If Not nvs(0).IsBound Then
             nvs(0).ChangeType(Type, False)

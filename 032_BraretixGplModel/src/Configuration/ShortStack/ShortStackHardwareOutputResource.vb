@@ -854,7 +854,7 @@ Namespace Configuration.ShortStack
             ' The common NV belongs to the "Program" object, not to this output's LonMark object.
             ' Its format is applied again on every call, with device scope and the program id.
             Dim commonNv As Braretix.Network.Data.Lon.INetworkVariable = DirectCast(CType(lonService.LonMarkObjects("Program"), ILonObject).GetObjectFromQuery("NetworkVariables:ProgrammaticName=" & CommonOutputVariableName, False), Braretix.Network.Data.Lon.INetworkVariable)
-            commonNv.ChangeFormat(New Braretix.Network.Data.Lon.TypeFormatInfo(CommonOutputVariableFormat, Braretix.Network.Data.Lon.Drf.FileScope.Device, lonService.ProgramId))
+            commonNv.ChangeFormat(New Braretix.Network.Data.Lon.TypeFormatInfo(CommonOutputVariableFormat, Braretix.Network.Data.Lon.Drf.FileScope.First, lonService.ProgramId))
             Return commonNv
         End Function
 
@@ -1148,7 +1148,7 @@ Namespace Configuration.ShortStack
             ' Types change only when the server supports the reserved feature or the device is
             ' online. Bound NVs keep their type. The NV definition resource at index 0 is then
             ' configured asynchronously.
-            If lonService.IsFeatureSupported(Braretix.Network.Data.Lon.ServerFeature.IsReservedFeatureOn) OrElse DevicePlatform.DeviceIsOnline Then
+            If lonService.IsFeatureSupported(Braretix.Network.Data.Lon.ServerFeature.NetworkVariableChangeTypeOffline) OrElse DevicePlatform.DeviceIsOnline Then
                 For Each nv In nvs
                     If Not nv.IsBound Then
                         ' Each NV gets its own clone of Type.
@@ -1206,17 +1206,17 @@ Namespace Configuration.ShortStack
                 Case OutputSignalType.Unassigned
                     Return True
                 Case OutputSignalType.Analog0To10Volts
-                    Return (SupportSignalTypeFeatures And HardwareOutputFeatures.Analog0To10VoltsSignal) > 0
+                    Return (SupportSignalTypeFeatures And HardwareOutputFeatures.Analog_0_10_V) > 0
                 Case OutputSignalType.Analog0To20Milliamps
-                    Return (SupportSignalTypeFeatures And HardwareOutputFeatures.Analog0To20MilliampsSignal) > 0
+                    Return (SupportSignalTypeFeatures And HardwareOutputFeatures.Analog_0_20_mA) > 0
                 Case OutputSignalType.Digital
-                    Return (SupportSignalTypeFeatures And HardwareOutputFeatures.DigitalSignal) > 0
+                    Return (SupportSignalTypeFeatures And HardwareOutputFeatures.Digital) > 0
                 Case OutputSignalType.PulseWidthModulation
-                    Return (SupportSignalTypeFeatures And HardwareOutputFeatures.PwmSignal) > 0
+                    Return (SupportSignalTypeFeatures And HardwareOutputFeatures.PulseWidthModulation) > 0
                 Case OutputSignalType.Pulse
-                    Return (SupportSignalTypeFeatures And HardwareOutputFeatures.PulseSignal) > 0
+                    Return (SupportSignalTypeFeatures And HardwareOutputFeatures.Pulse) > 0
                 Case OutputSignalType.Floating
-                    Return (SupportSignalTypeFeatures And HardwareOutputFeatures.FloatingSignal) > 0
+                    Return (SupportSignalTypeFeatures And HardwareOutputFeatures.Floating) > 0
                 Case Else
                     Return False
             End Select

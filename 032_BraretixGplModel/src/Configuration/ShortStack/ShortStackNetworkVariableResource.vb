@@ -239,9 +239,9 @@ Namespace Configuration.ShortStack
 
         Protected Sub SetupFromTemplate()
             Dim config As ILonService = DevicePlatform.Device.GetService(Of ILonService)()
-            Dim xmlTemplate As New Xml.XmlDocument
+            Dim xmlTemplate As New System.Xml.XmlDocument
             xmlTemplate.LoadXml(LonXmlDeviceTemplateManager.GetTemplate(config.ProgramId))
-            Dim nv As Xml.XmlElement = xmlTemplate.SelectSingleNode($"//NV[@name='{VariableName}']")
+            Dim nv As System.Xml.XmlElement = xmlTemplate.SelectSingleNode($"//NV[@name='{VariableName}']")
 
             'not name a index, so if we import a project, name will be reached ?
             Name = XmlTools.GetAttributeValue("displayName", nv, Name)
@@ -307,7 +307,7 @@ Namespace Configuration.ShortStack
 
             ' The type is only changed when dynamic creation is supported or the device is online,
             ' and never on a bound network variable.
-            If DevicePlatform.Device.GetService(Of ILonService).IsFeatureSupported(ServerFeature.LonDynamicCreation) OrElse DevicePlatform.DeviceIsOnline Then
+            If DevicePlatform.Device.GetService(Of ILonService).IsFeatureSupported(ServerFeature.NetworkVariableChangeTypeOffline) OrElse DevicePlatform.DeviceIsOnline Then
                 If Not nvar.IsBound Then
                     ' The type is changed before the format, so the format is applied to a
                     ' variable that already has the matching type.

@@ -43,7 +43,7 @@ Public Class ShortStackObjectResourceModifyHelper
     Dim nviModify As Network.Data.Lon.INetworkVariable = CType(lonService.GetObjectFromQuery("LonMarkObjects/NetworkVariables:ProgrammaticName=nviModify", False), Network.Data.Lon.INetworkVariable)
     ' The format is switched before the fields are written, because the field positions 0 to 3
     ' below follow UNVT_modify_val2.
-    nviModify.ChangeFormat(New Network.Data.Lon.TypeFormatInfo("UNVT_modify_val2", Network.Data.Lon.Drf.FileScope.System, lonService.ProgramId), True)
+    nviModify.ChangeFormat(New Network.Data.Lon.TypeFormatInfo("UNVT_modify_val2", Network.Data.Lon.Drf.FileScope.First, lonService.ProgramId), True)
 
     Select Case True
 
@@ -69,7 +69,7 @@ Public Class ShortStackObjectResourceModifyHelper
         nviModify.RootFieldNode.Nodes(0).Value = InternalValueType.LightOutput
 
       Case TypeOf resource Is ShortStackSunblindOutputResource
-        If CType(resource, ShortStackSunblindOutputResource).NetworkValueType = ShortStackSunblindOutputResource.SunblindNetworkValueType.Translation Then
+        If CType(resource, ShortStackSunblindOutputResource).NetworkValueType = SunblindOutputNetworkValueType.Translation Then
           nviModify.RootFieldNode.Nodes(0).Value = InternalValueType.SunblindTranslation
         Else
           nviModify.RootFieldNode.Nodes(0).Value = InternalValueType.SunblindRotation
@@ -102,7 +102,7 @@ Public Class ShortStackObjectResourceModifyHelper
     nviModify.Save()
 
     ' Raised after the save so that views showing MemoryValue refresh.
-    resource.NotifyPropertyChanged(New [Shared].Properties.PropertyChangedEventArgs(resource, "MemoryValue"))
+    resource.NotifyPropertyChanged(New PropertyChangedEventArgs(resource, "MemoryValue"))
 
   End Sub
 
