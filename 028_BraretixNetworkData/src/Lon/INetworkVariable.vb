@@ -20,6 +20,10 @@ Namespace Lon
         ''' Gets the LonMark object that holds the variable.
         ''' </summary>
         ReadOnly Property LonMarkObject As ILonMarkObject
+        ''' <summary>
+        ''' Gets the index of the variable in the device.
+        ''' </summary>
+        ReadOnly Property Index As Integer
 #End Region
 
 #Region "Methods"

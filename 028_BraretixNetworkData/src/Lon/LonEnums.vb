@@ -14,6 +14,8 @@ Namespace Lon
         Online = 4
         Offline = 6
         OfflineWithImage = 12
+        ' Guessed value (no file settles it): a state none of the others is.
+        Disabled = 5
     End Enum
 
     ''' <summary>
@@ -28,6 +30,10 @@ Namespace Lon
         ConfigurationPropertyChangeFormat
         Transactions
         MultipleThreadOperations
+        WriteEEPROM
+        NetworkImage
+        MultipleResponseMode
+        DeviceStateChangeEvent
     End Enum
 
     ''' <summary>
@@ -76,6 +82,10 @@ Namespace Lon
     Public Enum ExplicitMessageCode
         SetDeviceMode = &H6C
         NetworkVariableFetchRequest = &H73
+        ' The debug message code of the NeuronChip debugger and tasks (DebugMessageCode = 44).
+        DebugService = 44
+        ' Guessed value: the application message code of the ShortStack private transfer messages.
+        SendClientMessage = 45
     End Enum
 
     Public Enum ExplicitMessageServiceType

@@ -64,6 +64,7 @@ Namespace Lon.Drf
         NVTypeSet
         SNVTClass
         SCPTClass
+        [Boolean]
     End Enum
 
     ''' <summary>
@@ -88,6 +89,10 @@ Namespace Lon.Drf
         PrepareDownload
         CommitDownload
         OfflineForDownload
+        ' Guessed values (no file settles them).
+        ValueOnly
+        ReleaseMemory
+        StopObjectCode
     End Enum
 
 End Namespace

@@ -1569,6 +1569,23 @@ Namespace Lon.Xif
             End If
          End If
       End Sub
+      ''' <summary>
+      ''' Changes the format of a network variable (and its SCPTnvType property), as SetNetworkVariableDisplayName does.
+      ''' </summary>
+      Public Sub SetNetworkVariableFormat(lmoName As String, nvName As String, formatInfo As TypeFormatInfo, ByVal dic As SortedDictionary(Of Integer, String))
+         Dim xifNetworkVariable As NetworkVariable = GetXifNetworkVariable(lmoName, nvName)
+         If xifNetworkVariable Is Nothing Then
+            Console.WriteLine(nvName & " Not found")
+         ElseIf xifNetworkVariable.FormatName.Equals(formatInfo.FormatName) = False Then
+            xifNetworkVariable.Format = formatInfo
+            For Each cp As ConfigurationProperty In xifNetworkVariable.ConfigurationProperties
+               If cp.FormatName.Equals("SCPTnvType") = True Then
+                  SetnvTypeValue(cp, formatInfo, dic)
+                  Exit Sub
+               End If
+            Next
+         End If
+      End Sub
       Private Sub SetnvTypeValue(cp As ConfigurationProperty, newformat As TypeFormatInfo, dic As SortedDictionary(Of Integer, String))
          ' Each colon-separated hex field of the program id is converted to decimal and joined
          ' with the DRF field separator. Example: "0A:1F" becomes "10" and "31".

@@ -41,7 +41,7 @@ Public Class NeuronChipConstantEnum
     Private Sub InitializeObjects()
         Dim nodeInfo As New UserNodeInfo
         nodeInfo.SetSize(1)
-        nodeInfo.SetType(NodeType.EnumSet)
+        nodeInfo.SetType(NodeType.EnumerationSet)
 
         ' One byte sized as an enum set; -128 and 127 span a signed byte, matching the size set
         ' above.

@@ -40,7 +40,7 @@ Namespace Configuration.NeuronChip
             ' Value
             Dim valueInfo As New Drf.UserNodeInfo()
             valueInfo.SetSize(3)
-            valueInfo.SetType(CByte(Drf.NodeType.FIELD_SCLR_SIGNED_CNF))
+            valueInfo.SetType(CByte(Drf.NodeType.S24))
             ' The range -8388608 to 8388607 is exactly what 3 signed bytes can hold, matching
             ' SetSize(3).
             ConstantValue = New Drf.ScalarTreeNode(Nothing, valueInfo, -8388608, 8388607, 1, -2, 0)

@@ -137,18 +137,18 @@ Namespace Configuration.NeuronChip
                 ' GetFreeProgObject.
                 Dim lonCp As IConfigurationProperty = CType(CType(CType(platform, Platforms.NeuronChip.NeuronChipPlatform).Device.GetEntityFromQuery(
                                                          "LonMarkObjects:TypeIndex=" & Platforms.NeuronChip.NeuronChipPlatform.PlatformInformation.NodeObjectLonMarkObjectTypeIndex), ILonMarkObject).GetObjectFromQuery(String.Format("ConfigurationProperties:TypeIndex={0}", 17), False), IConfigurationProperty)
-                lonCp.Refresh()
+                lonCp.Refresh(False)
                 m_Location.RawValue = lonCp.RawValue
 
                 Dim FreeProgObject As ILonMarkObject
                 FreeProgObject = CType(platform, Platforms.NeuronChip.NeuronChipPlatform).GetFreeProgObject
 
                 lonCp = CType(FreeProgObject.GetObjectFromQuery(String.Format("ConfigurationProperties:TypeIndex={0}", 52), False), IConfigurationProperty)
-                lonCp.Refresh()
+                lonCp.Refresh(False)
                 m_GlobalMinSendtime.RawValue = lonCp.RawValue
 
                 lonCp = CType(FreeProgObject.GetObjectFromQuery(String.Format("ConfigurationProperties:TypeIndex={0}", 49), False), IConfigurationProperty)
-                lonCp.Refresh()
+                lonCp.Refresh(False)
                 m_GlobalMaxSendtime.RawValue = lonCp.RawValue
 
 

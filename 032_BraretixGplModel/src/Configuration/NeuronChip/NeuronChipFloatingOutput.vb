@@ -255,12 +255,12 @@ Namespace Configuration.NeuronChip
       Dim BehaviorNode As New BitFieldTreeNode(s, UINTField, 0, 1, 1, 0, 0, False, 6, 1)
 
       'Set the type for every configuration properties
-      m_StartOutput.ChangeFormat(New TypeFormatInfo(NodeType.nt_uint8))  'UNL: UINT
-      m_OpenOutput.ChangeFormat(New TypeFormatInfo(NodeType.nt_uint8))  'UNL: UINT
-      m_CloseOutput.ChangeFormat(New TypeFormatInfo(NodeType.nt_uint8))  'UNL: UINT
-      m_MinPulseOn.ChangeFormat(New TypeFormatInfo(NodeType.nt_uint16)) ' UNL: UINT
-      m_MinPulseOff.ChangeFormat(New TypeFormatInfo(NodeType.nt_uint16)) ' UNL: UINT
-      m_DriveTime.ChangeFormat(New TypeFormatInfo(NodeType.nt_uint16))  'UNL: UINT
+      m_StartOutput.ChangeFormat(New TypeFormatInfo(NodeType.UnsignedChar))  'UNL: UINT
+      m_OpenOutput.ChangeFormat(New TypeFormatInfo(NodeType.UnsignedChar))  'UNL: UINT
+      m_CloseOutput.ChangeFormat(New TypeFormatInfo(NodeType.UnsignedChar))  'UNL: UINT
+      m_MinPulseOn.ChangeFormat(New TypeFormatInfo(NodeType.UnsignedLong)) ' UNL: UINT
+      m_MinPulseOff.ChangeFormat(New TypeFormatInfo(NodeType.UnsignedLong)) ' UNL: UINT
+      m_DriveTime.ChangeFormat(New TypeFormatInfo(NodeType.UnsignedLong))  'UNL: UINT
       ' The default drive time of 950 set below satisfies this minimum.
       CType(m_DriveTime.RootFieldNode, ScalarTreeNode).CustomLimits.Minimum = 100
       ' DirectionNode is added first so it becomes Nodes(0), the bit used to derive open and close

@@ -219,7 +219,7 @@ Namespace Configuration.NeuronChip
 
             Dim valueNodeInfo As New UserNodeInfo
             valueNodeInfo.SetSize(3)
-            valueNodeInfo.SetType(NodeType.Scalar)
+            valueNodeInfo.SetType(NodeType.S24)
             ' Full signed 24-bit range, matching the 3-byte size set just above.
             m_Value = New ScalarTreeNode(Nothing, valueNodeInfo, -8388608, 8388607, 1, -2, 0)
 
@@ -260,17 +260,17 @@ Namespace Configuration.NeuronChip
             m_ThermistorType.ChangeFormat(New TypeFormatInfo(NodeType.Enumeration))
             m_InputMin.ChangeFormat(New TypeFormatInfo(NodeType.Float))
             m_InputMax.ChangeFormat(New TypeFormatInfo(NodeType.Float))
-            m_MinValue.ChangeFormat(New TypeFormatInfo(NodeType.Scalar))
+            m_MinValue.ChangeFormat(New TypeFormatInfo(NodeType.S24))
             m_MinValue.FixedLength = ValueLength
-            m_MaxValue.ChangeFormat(New TypeFormatInfo(NodeType.Scalar))
+            m_MaxValue.ChangeFormat(New TypeFormatInfo(NodeType.S24))
             m_MaxValue.FixedLength = ValueLength
-            m_Offset.ChangeFormat(New TypeFormatInfo(NodeType.Short))
+            m_Offset.ChangeFormat(New TypeFormatInfo(NodeType.SignedLong))
             m_Offset.FixedLength = 2
-            m_UseFilter.ChangeFormat(New TypeFormatInfo(NodeType.Boolean))
-            m_IsPulsed.ChangeFormat(New TypeFormatInfo(NodeType.Boolean))
-            m_ReverseAction.ChangeFormat(New TypeFormatInfo(NodeType.Boolean))
+            m_UseFilter.ChangeFormat(New TypeFormatInfo(NodeType.UnsignedChar))
+            m_IsPulsed.ChangeFormat(New TypeFormatInfo(NodeType.UnsignedChar))
+            m_ReverseAction.ChangeFormat(New TypeFormatInfo(NodeType.UnsignedChar))
             m_InputValues.ChangeFormat(New TypeFormatInfo(NodeType.Float))
-            m_FinalValues.ChangeFormat(New TypeFormatInfo(NodeType.Scalar))
+            m_FinalValues.ChangeFormat(New TypeFormatInfo(NodeType.S24))
 
             If Not m_SerializedData Is Nothing Then
                 ' Suppresses the SignalInterpretation change notification while the stored bytes
@@ -581,12 +581,12 @@ Namespace Configuration.NeuronChip
                 Case 2
                     ' 2, 3 or 5 v
                     'Set max and set min will be enough for the setMinValue() to work
-                    Me.m_MaxValue.ChangeFormat(New TypeFormatInfo(NodeType.Scalar))
+                    Me.m_MaxValue.ChangeFormat(New TypeFormatInfo(NodeType.S24))
                     ' MinValue and MaxValue follow the table's final values; zeroed unused entries
                     ' also take part.
                     Me.m_MinValue.Value = Me.GetMinimumTranstableFinalValue()
 
-                    Me.m_MaxValue.ChangeFormat(New TypeFormatInfo(NodeType.Scalar))
+                    Me.m_MaxValue.ChangeFormat(New TypeFormatInfo(NodeType.S24))
                     Me.m_MaxValue.Value = Me.GetMaximumTranstableFinalValue()
                     ' Validates the value
                     Me.ValidateTranstable()
@@ -594,10 +594,10 @@ Namespace Configuration.NeuronChip
                 Case 4
                     ' Setpoint and Offset
                     ' Set the max and set the min
-                    Me.m_MaxValue.ChangeFormat(New TypeFormatInfo(NodeType.Scalar))
+                    Me.m_MaxValue.ChangeFormat(New TypeFormatInfo(NodeType.S24))
                     Me.m_MinValue.Value = Me.GetMinimumTranstableFinalValue()
 
-                    Me.m_MaxValue.ChangeFormat(New TypeFormatInfo(NodeType.Scalar))
+                    Me.m_MaxValue.ChangeFormat(New TypeFormatInfo(NodeType.S24))
                     Me.m_MaxValue.Value = Me.GetMaximumTranstableFinalValue()
                 Case 3, 5
                     'Thermistor and RH

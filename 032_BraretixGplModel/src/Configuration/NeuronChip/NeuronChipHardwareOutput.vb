@@ -195,7 +195,7 @@ Namespace Configuration.NeuronChip
                 ' example, Index 3 reads bytes 18 to 23.
                 ftpFile.StartPosition = OutputConfigurationSize * Index
                 ftpFile.ReadBufferLength = OutputConfigurationSize
-                platform.Device.ReadFtpFile(ftpFile)
+                CType(platform.Device, LonDevice).ReadFtpFile(ftpFile)
                 Me.ReadConfigurationFromDevice(ftpFile.Data)
             Catch ex As ArgumentOutOfRangeException
                 m_SignalType.Value = 0
@@ -232,10 +232,10 @@ Namespace Configuration.NeuronChip
         ''' device.
         ''' </summary>
         Private Sub InitializeObjects()
-            m_SignalType.ChangeFormat(New TypeFormatInfo(Drf.NodeType.U8))
-            m_MinValue.ChangeFormat(New TypeFormatInfo(Drf.NodeType.SLT))
-            m_MaxValue.ChangeFormat(New TypeFormatInfo(Drf.NodeType.SLT))
-            m_ReverseAction.ChangeFormat(New TypeFormatInfo(Drf.NodeType.BOOLEAN))
+            m_SignalType.ChangeFormat(New TypeFormatInfo(Drf.NodeType.UnsignedChar))
+            m_MinValue.ChangeFormat(New TypeFormatInfo(Drf.NodeType.SignedLong))
+            m_MaxValue.ChangeFormat(New TypeFormatInfo(Drf.NodeType.SignedLong))
+            m_ReverseAction.ChangeFormat(New TypeFormatInfo(Drf.NodeType.UnsignedChar))
 
             m_OutputSignalTypesTypeIndex = NeuronChipPlatform.PlatformInformation.OutputSignalTypesTypeIndex
 
@@ -250,7 +250,7 @@ Namespace Configuration.NeuronChip
 
             Dim hardwareOutputValueUserNodeInfo As New UserNodeInfo
             hardwareOutputValueUserNodeInfo.SetSize(2)
-            hardwareOutputValueUserNodeInfo.SetType(Drf.NodeType.SLT)
+            hardwareOutputValueUserNodeInfo.SetType(Drf.NodeType.SignedLong)
             m_Value = New ScalarTreeNode(Nothing, hardwareOutputValueUserNodeInfo, 0, 10000, 1, -2, 0)
 
             m_AllCps.DataEntities.Add(m_SignalType)
@@ -378,7 +378,7 @@ Namespace Configuration.NeuronChip
                     ' offset only while GetBinarySettings returns OutputConfigurationSize bytes.
                     ' For example, Index 3 gives 6 * 3 = 18.
                     ftpFile.StartPosition = ftpFile.DataLength * Index
-                    platform.Device.WriteFtpFile(ftpFile)
+                    CType(platform.Device, LonDevice).WriteFtpFile(ftpFile)
 
                     ' The PWM period is sent only for signal type 2.
                     If m_SignalType.RawValue(0) = 2 And m_PwmPeriodResource IsNot Nothing Then
@@ -392,7 +392,7 @@ Namespace Configuration.NeuronChip
                     ' Device object names are 1-based: Index 0 addresses "HwOutput1". If the
                     ' object is missing, the configuration file has already been written when this
                     ' throws.
-                    Dim output = platform.Device.LonMarkObjects("HwOutput" & (Index + 1))
+                    Dim output = CType(platform.Device, LonDevice).LonMarkObjects("HwOutput" & (Index + 1))
                     If output Is Nothing Then Throw New InvalidOperationException("The hardware output " & (Index + 1) & " doesn't exist.")
                     output.SendRequest(Network.Data.Lon.Drf.ObjectRequest.Reset)
 

@@ -109,7 +109,7 @@ Namespace Configuration.NeuronChip
 
             ' The format is applied first so the raw bytes assigned below are sized and read as
             ' SNVT_time_sec.
-            m_PwmPeriod.ChangeFormat(New TypeFormatInfo(NodeType.SNVT_time_sec))
+            m_PwmPeriod.ChangeFormat(New TypeFormatInfo("SNVT_time_sec"))
 
             If m_SerializedData IsNot Nothing Then
                 'This is an existent resource!

@@ -155,15 +155,15 @@ Namespace Configuration.NeuronChip
             ' differs from the stored one. Otherwise the bound variable keeps its current format.
             If Me.NvType <> bound.Type Then
                 If Me.ResourceManager.Project.MeasurementSystem = Network.Data.MeasurementSystem.Metric Then
-                    CType(bound, Network.Data.Lon.LonDataObject).Format.ChangeToDefaultSI()
+                    CType(bound, Network.Data.Lon.DataEntity).Format.ChangeToDefaultSI()
                 Else
-                    CType(bound, Network.Data.Lon.LonDataObject).Format.ChangeToDefaultUS()
+                    CType(bound, Network.Data.Lon.DataEntity).Format.ChangeToDefaultUS()
                 End If
             End If
             ' NvType is set before Format because the Format setter pushes the format to the bound
             ' variable and rebuilds ResourceFormat.
             Me.NvType = bound.Type
-            Me.Format = (CType(bound, Network.Data.Lon.LonDataObject)).Format
+            Me.Format = (CType(bound, Network.Data.Lon.DataEntity)).Format
         End Sub
 
 
@@ -306,10 +306,10 @@ Namespace Configuration.NeuronChip
             Dim bound As Network.Data.Lon.INetworkVariable = CType(Me.DevicePlatform, Platforms.NeuronChip.NeuronChipPlatform).GetNetworkVariable(Me.Index)
             ' Unlike RefreshTypeFromVariable, this resets the bound format to the
             ' measurement-system default whatever the current type is.
-            If Me.ResourceManager.Project.MeasurementSystem = Network.Data.MeasurementSystem.Metric Then CType(bound, Network.Data.Lon.LonDataObject).Format.ChangeToDefaultSI() Else CType(bound, Network.Data.Lon.LonDataObject).Format.ChangeToDefaultUS()
-            CType(bound, Network.Data.Lon.LonDataObject).ChangeFormat(CType(bound, Network.Data.Lon.LonDataObject).Format)
+            If Me.ResourceManager.Project.MeasurementSystem = Network.Data.MeasurementSystem.Metric Then CType(bound, Network.Data.Lon.DataEntity).Format.ChangeToDefaultSI() Else CType(bound, Network.Data.Lon.DataEntity).Format.ChangeToDefaultUS()
+            CType(bound, Network.Data.Lon.DataEntity).ChangeFormat(CType(bound, Network.Data.Lon.DataEntity).Format)
             Me.NvType = bound.Type
-            Me.Format = CType(bound, Network.Data.Lon.LonDataObject).Format
+            Me.Format = CType(bound, Network.Data.Lon.DataEntity).Format
         End Sub
 
 #End Region

@@ -23,6 +23,13 @@ Namespace Configuration.NeuronChip
         ''' </summary>
         Public Const PidConfigurationSize As Integer = 15
 
+        ''' <summary>
+        ''' Values of the Reversed property (the action of the PID).
+        ''' </summary>
+        Public Enum PidType
+            Reversed = 1
+        End Enum
+
 #Region "Property definitions"
         Public ReadOnly Property ProportionalBand() As UnboundConfigurationProperty
             Get
@@ -101,14 +108,14 @@ Namespace Configuration.NeuronChip
         ''' are both taken under these types.
         ''' </summary>
         Protected Overrides Sub InternalSetupResource()
-            m_ProportionalBand.ChangeFormat(New TypeFormatInfo(Drf.NodeType.Uint16))
-            m_IntegralGain.ChangeFormat(New TypeFormatInfo(Drf.NodeType.Uint16))
+            m_ProportionalBand.ChangeFormat(New TypeFormatInfo(Drf.NodeType.UnsignedLong))
+            m_IntegralGain.ChangeFormat(New TypeFormatInfo(Drf.NodeType.UnsignedLong))
             m_IntegralTime.ChangeFormat(New TypeFormatInfo("SNVT_time_sec"))
-            m_DerivativeGain.ChangeFormat(New TypeFormatInfo(Drf.NodeType.Uint16))
+            m_DerivativeGain.ChangeFormat(New TypeFormatInfo(Drf.NodeType.UnsignedLong))
             m_DerivativeTime.ChangeFormat(New TypeFormatInfo("SNVT_time_sec"))
-            m_DeadBand.ChangeFormat(New TypeFormatInfo(Drf.NodeType.Uint16))
-            m_Bias.ChangeFormat(New TypeFormatInfo(Drf.NodeType.Uint16))
-            m_Reversed.ChangeFormat(New TypeFormatInfo(Drf.NodeType.Bool))
+            m_DeadBand.ChangeFormat(New TypeFormatInfo(Drf.NodeType.UnsignedLong))
+            m_Bias.ChangeFormat(New TypeFormatInfo(Drf.NodeType.UnsignedLong))
+            m_Reversed.ChangeFormat(New TypeFormatInfo(Drf.NodeType.UnsignedChar))
 
             ' m_SerializedData is only set by the deserialization constructor. Clearing it after
             ' use means a later setup never reapplies the stale data.

@@ -159,7 +159,7 @@ Namespace Configuration.NeuronChip
       Dim l_FileTransfer As New FileTransfer()
       Dim l_FieldIndex As Integer
 
-      l_FileTransfer.FileIndex = ConfigurationFiles.AirTerminalUnitConfiguration
+      l_FileTransfer.FileIndex = ResourceFileIndex.SmartSensor
       l_FileTransfer.StartPosition = 0
       l_FileTransfer.ReadBufferLength = ConfigurationFileSize
       CType(platform.Device, LonDevice).ReadFtpFile(l_FileTransfer)
@@ -281,12 +281,12 @@ Namespace Configuration.NeuronChip
     Protected Overrides Sub InternalSetupResource()
 
       ' Lon formats
-      m_ModuleType.ChangeFormat(New TypeFormatInfo(NodeType.EnumType))
+      m_ModuleType.ChangeFormat(New TypeFormatInfo(NodeType.Enumeration))
       m_HomePageFlag.ChangeFormat(New TypeFormatInfo("SNVT_state"))
       m_DisplayFlag.ChangeFormat(New TypeFormatInfo("SNVT_state"))
-      m_UseSiTempUnit.ChangeFormat(New TypeFormatInfo(NodeType.BoolType))
+      m_UseSiTempUnit.ChangeFormat(New TypeFormatInfo(NodeType.UnsignedChar))
       m_FanSpeedFlag.ChangeFormat(New TypeFormatInfo("SNVT_state"))
-      m_DefaultFanSpeed.ChangeFormat(New TypeFormatInfo(NodeType.NumericType))
+      m_DefaultFanSpeed.ChangeFormat(New TypeFormatInfo(NodeType.UnsignedChar))
       m_HvacModeFlag1.ChangeFormat(New TypeFormatInfo("SNVT_state"))
       m_HvacModeFlag2.ChangeFormat(New TypeFormatInfo("SNVT_state"))
       ' The welcome-message format depends on the device program ID. CType requires
@@ -294,10 +294,10 @@ Namespace Configuration.NeuronChip
       m_WelcomeMessage.ChangeFormat(New TypeFormatInfo("UCPTwelcomeMsg", CType(-1, FileScope), CType(DevicePlatform.Device, LonDevice).ProgramId))
 
       For Each l_Property In m_NumberOfDecimals
-        l_Property.ChangeFormat(New TypeFormatInfo(NodeType.NumericType))
+        l_Property.ChangeFormat(New TypeFormatInfo(NodeType.UnsignedChar))
       Next
       For Each l_Property In m_Units
-        l_Property.ChangeFormat(New TypeFormatInfo(NodeType.NumericType))
+        l_Property.ChangeFormat(New TypeFormatInfo(NodeType.UnsignedChar))
       Next
       For Each l_Property In m_Descriptions
         l_Property.ChangeFormat(New TypeFormatInfo("SNVT_str_asc"))
@@ -353,7 +353,7 @@ Namespace Configuration.NeuronChip
         HomePageFlag.RootFieldNode.Nodes(ConfigurationFileBitCodes.DisplayHvacModeIcon).Value = 1
 
         ' Measurement system
-        m_UseSiTempUnit.Value = IIf(ResourceManager.Project.MeasurementSystem = MeasurementSystem.International, 1, 0)
+        m_UseSiTempUnit.Value = IIf(ResourceManager.Project.MeasurementSystem = MeasurementSystem.Metric, 1, 0)
 
         ' set default setpoint node
         Dim tempOutputRes As NeuronChipSmartSensorOutputResource = GetSmartSensorOutputResource(SmartSensorOutputType.Temp)
@@ -546,7 +546,7 @@ Namespace Configuration.NeuronChip
         File.Data = GetBinarySettings(platform)
         ' This is the same file index and start position that ReadConfigurationFromDevice reads
         ' from.
-        File.FileIndex = Braretix.Gpl.Model.Configuration.ConfigurationFiles.AirTerminalUnitConfiguration
+        File.FileIndex = ResourceFileIndex.SmartSensor
         File.StartPosition = 0
 
         CType(platform.Device, LonDevice).WriteFtpFile(File)
@@ -665,7 +665,7 @@ Namespace Configuration.NeuronChip
       m_CurrentOutputConfiguration.Add(overrideOutput)
 
       If acquireResourcesFromSubResources Then
-        AcquireResourcesFromSubResources()
+        Me.AcquireResourcesFromSubResources()
       Else
         AcquireResources()
       End If

@@ -152,7 +152,7 @@ Namespace Configuration.NeuronChip
 
             Dim valueNodeInfo = New UserNodeInfo
             valueNodeInfo.SetSize(ValueLength)
-            valueNodeInfo.SetType(NodeType.Signed)
+            valueNodeInfo.SetType(NodeType.SignedLong)
             ' Two signed bytes match ValueLength, so the value ranges from -32768 to 32767.
             Me.m_Value = New ScalarTreeNode(Nothing, valueNodeInfo, Short.MinValue, Short.MaxValue, 1, -2, 0)
         End Sub
@@ -177,7 +177,7 @@ Namespace Configuration.NeuronChip
         Protected Overrides Sub InternalSetupResource()
             ' The format has to be set before the saved configuration string is deserialized
             ' below, since that string is read against it.
-            Me.m_ComInputConfig.ChangeFormat(New TypeFormatInfo("UCPTcomInputCfg", FileScope.All, CType(DevicePlatform.Device, LonDevice).ProgramId))
+            Me.m_ComInputConfig.ChangeFormat(New TypeFormatInfo("UCPTcomInputCfg", FileScope.First, CType(DevicePlatform.Device, LonDevice).ProgramId))
             Dim node As EnumTreeNode = TryCast(Me.m_ComInputConfig.RootFieldNode.Nodes(1), EnumTreeNode)
             ' The ContainsKey check keeps repeated setups from adding member 6 twice.
             If (Not node Is Nothing AndAlso Not node.Members.ContainsKey(6)) Then

@@ -84,7 +84,7 @@ Namespace Configuration.NeuronChip
             ' Value
             Dim valueInfo As New Drf.UserNodeInfo()
             valueInfo.SetSize(1)
-            valueInfo.SetType(CByte(Drf.NodeType.FIELD_SCLR_CNF))
+            valueInfo.SetType(CByte(Drf.NodeType.SignedChar))
             Value = New Drf.ScalarTreeNode(Nothing, valueInfo, SByte.MinValue, SByte.MaxValue, 1, 0, 0)
         End Sub
 

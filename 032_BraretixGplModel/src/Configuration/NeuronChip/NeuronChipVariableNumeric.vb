@@ -84,7 +84,7 @@ Namespace Configuration.NeuronChip
             ' Value
             Dim valueInfo As New Drf.UserNodeInfo()
             valueInfo.SetSize(3)
-            valueInfo.SetType(CByte(Drf.NodeType.FIELD_SCLR_SIGNED_CNF))
+            valueInfo.SetType(CByte(Drf.NodeType.S24))
             ' -8388608 to 8388607 is the full range of a 3-byte signed value, for example 8388607
             ' is 0x7FFFFF.
             Value = New Drf.ScalarTreeNode(Nothing, valueInfo, -8388608, 8388607, 1, -2, 0)

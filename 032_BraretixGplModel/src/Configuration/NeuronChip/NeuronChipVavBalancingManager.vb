@@ -36,11 +36,11 @@ Public Class NeuronChipVavBalancingManager
         ' flow format maps to its calibration format for the device's program ID; the name match
         ' ignores case.
         If flowFormat.FormatName.Equals("SNVT_flow#SI", StringComparison.InvariantCultureIgnoreCase) Then
-            calibratedFlowFormat = New Braretix.Network.Data.Lon.TypeFormatInfo("UNVT_flow_calib#SI", Braretix.Network.Data.Lon.Drf.FileScope.All, CType(platform.Device, Braretix.Network.Data.Lon.LonDevice).ProgramId)
+            calibratedFlowFormat = New Braretix.Network.Data.Lon.TypeFormatInfo("UNVT_flow_calib#SI", Braretix.Network.Data.Lon.Drf.FileScope.First, CType(platform.Device, Braretix.Network.Data.Lon.LonDevice).ProgramId)
         ElseIf flowFormat.FormatName.Equals("UNVT_flow#SI_m3h", StringComparison.InvariantCultureIgnoreCase) Then
-            calibratedFlowFormat = New Braretix.Network.Data.Lon.TypeFormatInfo("UNVT_flow_calib#SI_m3h", Braretix.Network.Data.Lon.Drf.FileScope.All, CType(platform.Device, Braretix.Network.Data.Lon.LonDevice).ProgramId)
+            calibratedFlowFormat = New Braretix.Network.Data.Lon.TypeFormatInfo("UNVT_flow_calib#SI_m3h", Braretix.Network.Data.Lon.Drf.FileScope.First, CType(platform.Device, Braretix.Network.Data.Lon.LonDevice).ProgramId)
         ElseIf flowFormat.FormatName.Equals("SNVT_flow#US", StringComparison.InvariantCultureIgnoreCase) Then
-            calibratedFlowFormat = New Braretix.Network.Data.Lon.TypeFormatInfo("UNVT_flow_calib#US", Braretix.Network.Data.Lon.Drf.FileScope.All, CType(platform.Device, Braretix.Network.Data.Lon.LonDevice).ProgramId)
+            calibratedFlowFormat = New Braretix.Network.Data.Lon.TypeFormatInfo("UNVT_flow_calib#US", Braretix.Network.Data.Lon.Drf.FileScope.First, CType(platform.Device, Braretix.Network.Data.Lon.LonDevice).ProgramId)
         Else
             ' Any other flow format is rejected before the variable's format is changed.
             Throw New InvalidExpressionException(My.Resources.Model_Strings.NeuronChipVavBalancingManager_New_InvalidFormat)

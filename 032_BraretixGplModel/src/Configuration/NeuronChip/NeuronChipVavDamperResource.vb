@@ -141,9 +141,9 @@ Namespace Configuration.NeuronChip
             ' The damper response type is resolved against the device's program ID.
             ' DevicePlatform.Device must be a LonDevice or the DirectCast throws
             ' InvalidCastException.
-            m_DamperResponse.ChangeFormat(New TypeFormatInfo("UCPTdamperResponse", FileScope.NoScope, DirectCast(DevicePlatform.Device, LonDevice).ProgramId))
-            m_Direction.ChangeFormat(New TypeFormatInfo(NodeType.UnsignedByte))
-            m_UseExternalDamper.ChangeFormat(New TypeFormatInfo(NodeType.UnsignedByte))
+            m_DamperResponse.ChangeFormat(New TypeFormatInfo("UCPTdamperResponse", FileScope.First, DirectCast(DevicePlatform.Device, LonDevice).ProgramId))
+            m_Direction.ChangeFormat(New TypeFormatInfo(NodeType.UnsignedChar))
+            m_UseExternalDamper.ChangeFormat(New TypeFormatInfo(NodeType.UnsignedChar))
 
             ' Raw values from serialized data can only be applied after the formats above are set.
             ' That is why the constructor keeps the SerializationInfo instead of reading it.
@@ -280,10 +280,10 @@ Namespace Configuration.NeuronChip
                 ' time, both on nvoDamperPos. ConfigureDevice writes through the same indices, so
                 ' both places must stay in step.
                 Dim cpSendTime As IConfigurationProperty = DirectCast(nvo.GetObjectFromQuery(String.Format("ConfigurationProperties:TypeIndex={0}", 49), False), IConfigurationProperty)
-                cpSendTime.Refresh()
+                cpSendTime.Refresh(False)
                 m_MaxSendTime.RawValue = cpSendTime.RawValue
                 cpSendTime = DirectCast(nvo.GetObjectFromQuery(String.Format("ConfigurationProperties:TypeIndex={0}", 52), False), IConfigurationProperty)
-                cpSendTime.Refresh()
+                cpSendTime.Refresh(False)
                 m_MinSendTime.RawValue = cpSendTime.RawValue
 
                 If (readVAVUniqueParameters) Then
@@ -346,7 +346,7 @@ Namespace Configuration.NeuronChip
             ' nvoDamperPos, under the platform's DamperResponseTypeIndex.
             ' ConfigureVAVUniqueParameters writes through the same query.
             cpDamperResponse = DirectCast(DirectCast(DirectCast(platform, Platforms.NeuronChip.NeuronChipPlatform).GetFreeProgObject(), ILonObject).GetObjectFromQuery(String.Format("ConfigurationProperties:TypeIndex={0}", Platforms.NeuronChip.NeuronChipPlatform.PlatformInformation.DamperResponseTypeIndex), False), IConfigurationProperty)
-            cpDamperResponse.Refresh()
+            cpDamperResponse.Refresh(False)
             m_DamperResponse.RawValue = cpDamperResponse.RawValue
 
             Save()

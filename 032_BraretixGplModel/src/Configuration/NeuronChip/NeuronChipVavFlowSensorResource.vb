@@ -241,7 +241,7 @@ Namespace Configuration.NeuronChip
             m_NominalAirFlow.ChangeFormat(New TypeFormatInfo("SCPTnomAirFlow#SI"))
             ' The k-factor format is scoped to the device program id. DevicePlatform.Device must
             ' be a LonDevice, or the cast throws.
-            m_KFactor.ChangeFormat(New TypeFormatInfo("UCPTkfactor#SI", FileScope.GlobalOrEquipment, DirectCast(DevicePlatform.Device, LonDevice).ProgramId))
+            m_KFactor.ChangeFormat(New TypeFormatInfo("UCPTkfactor#SI", FileScope.First, DirectCast(DevicePlatform.Device, LonDevice).ProgramId))
             ' The three send-time pairs share the same max and min send-time formats.
             m_DifferentialPressureMaxSendTime.ChangeFormat(New TypeFormatInfo("SCPTmaxSendTime"))
             m_DifferentialPressureMinSendTime.ChangeFormat(New TypeFormatInfo("SCPTminSendTime"))
@@ -253,7 +253,7 @@ Namespace Configuration.NeuronChip
             m_DuctArea.ChangeFormat(New TypeFormatInfo("SNVT_area#SI"))
             m_PitotFactor.ChangeFormat(New TypeFormatInfo(NodeType.Float))
             m_BalancingMode.ChangeFormat(New TypeFormatInfo(NodeType.Enumeration))
-            m_VVTMode.ChangeFormat(New TypeFormatInfo(NodeType.Boolean))
+            m_VVTMode.ChangeFormat(New TypeFormatInfo(NodeType.UnsignedChar))
 
             ' The saved hex strings are applied only here, after every property has been given its
             ' format. The keys must match the ones written in GetObjectData.
@@ -424,7 +424,7 @@ Namespace Configuration.NeuronChip
                 ElseIf m_FlowUnit.Value = FlowUnits.M3H Then
                     ' The m3/h format is scoped to the device program id, as the k-factor format
                     ' is. Both casts need a LonDevice.
-                    m_Format = New TypeFormatInfo("UNVT_flow#SI_m3h", FileScope.GlobalOrEquipment, DirectCast(platform.Device, LonDevice).ProgramId)
+                    m_Format = New TypeFormatInfo("UNVT_flow#SI_m3h", FileScope.First, DirectCast(platform.Device, LonDevice).ProgramId)
                 Else
                     m_Format = New TypeFormatInfo("SNVT_flow#SI")
                 End If
@@ -436,24 +436,24 @@ Namespace Configuration.NeuronChip
                 ' network variable, TypeIndex 49 feeds the max send time and 52 the min.
                 ' ConfigureDevice must keep the same pairing.
                 Dim param As IConfigurationProperty = nv.GetObjectFromQuery(String.Format("ConfigurationProperties:TypeIndex={0}", 49), False)
-                param.Refresh()
+                param.Refresh(False)
                 m_DifferentialPressureMaxSendTime.RawValue = param.RawValue
                 param = nv.GetObjectFromQuery(String.Format("ConfigurationProperties:TypeIndex={0}", 52), False)
-                param.Refresh()
+                param.Refresh(False)
                 m_DifferentialPressureMinSendTime.RawValue = param.RawValue
                 nv = DirectCast(DirectCast(platform, NeuronChipPlatform).Device, RootEntity).GetEntityFromQuery("LonMarkObjects/NetworkVariables:ProgrammaticName=nvoAirFlow")
                 param = nv.GetObjectFromQuery(String.Format("ConfigurationProperties:TypeIndex={0}", 49), False)
-                param.Refresh()
+                param.Refresh(False)
                 m_AirFlowMaxSendTime.RawValue = param.RawValue
                 param = nv.GetObjectFromQuery(String.Format("ConfigurationProperties:TypeIndex={0}", 52), False)
-                param.Refresh()
+                param.Refresh(False)
                 m_AirFlowMinSendTime.RawValue = param.RawValue
                 nv = DirectCast(DirectCast(platform, NeuronChipPlatform).Device, RootEntity).GetEntityFromQuery("LonMarkObjects/NetworkVariables:ProgrammaticName=nvoFlowSetpoint")
                 param = nv.GetObjectFromQuery(String.Format("ConfigurationProperties:TypeIndex={0}", 49), False)
-                param.Refresh()
+                param.Refresh(False)
                 m_FlowSetPointMaxSendTime.RawValue = param.RawValue
                 param = nv.GetObjectFromQuery(String.Format("ConfigurationProperties:TypeIndex={0}", 52), False)
-                param.Refresh()
+                param.Refresh(False)
                 m_FlowSetPointMinSendTime.RawValue = param.RawValue
 
                 ' False skips nominal airflow and k-factor, so the values held for them stay as
@@ -464,7 +464,7 @@ Namespace Configuration.NeuronChip
 
                 Dim prog = DirectCast(platform, NeuronChipPlatform).GetFreeProgObject
                 param = prog.GetObjectFromQuery(String.Format("ConfigurationProperties:TypeIndex={0}", NeuronChipPlatform.PlatformInformation.ObjectOptionsTypeIndex), False)
-                param.Refresh()
+                param.Refresh(False)
                 ' The VVT mode is field node 4 of the object options property. ConfigureDevice
                 ' writes back the same node.
                 m_VVTMode.RawValue = param.RootFieldNode.Nodes(4).RawValue
@@ -488,11 +488,11 @@ Namespace Configuration.NeuronChip
         Public Sub ReadVAVUniqueParametersFromDevice(platform As Platform)
             Dim prog As ILonMarkObject = DirectCast(platform, NeuronChipPlatform).GetFreeProgObject
             Dim param As IConfigurationProperty = prog.GetObjectFromQuery(String.Format("ConfigurationProperties:TypeIndex={0}", 57), False)
-            param.Refresh()
+            param.Refresh(False)
             m_NominalAirFlow.RawValue = param.RawValue
 
             param = prog.GetObjectFromQuery(String.Format("ConfigurationProperties:TypeIndex={0}", NeuronChipPlatform.PlatformInformation.KFactorTypeIndex), False)
-            param.Refresh()
+            param.Refresh(False)
             m_KFactor.RawValue = param.RawValue
 
             Save()
@@ -501,7 +501,7 @@ Namespace Configuration.NeuronChip
         Public Sub ReadKfactorFromDevice(platform As Platform)
             Dim prog As ILonMarkObject = DirectCast(platform, NeuronChipPlatform).GetFreeProgObject
             Dim param As IConfigurationProperty = prog.GetObjectFromQuery(String.Format("ConfigurationProperties:TypeIndex={0}", NeuronChipPlatform.PlatformInformation.KFactorTypeIndex), False)
-            param.Refresh()
+            param.Refresh(False)
 
             ' Validation is switched off so that a device k-factor outside the validation rules
             ' still loads. Finally turns it back on even if the assignment throws. It always ends

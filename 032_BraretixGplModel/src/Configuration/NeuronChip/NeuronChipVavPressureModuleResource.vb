@@ -167,7 +167,7 @@ Partial Public Class NeuronChipVavPressureModuleResource
         m_MinSendTime.ChangeFormat(New TypeFormatInfo("SCPTminSendTime"))
 
         ' Formats are applied first; the serialized raw bytes below are assigned after them.
-        m_PresureUnit.ChangeFormat(New TypeFormatInfo(NodeType.ScalarValue))
+        m_PresureUnit.ChangeFormat(New TypeFormatInfo(NodeType.UnsignedChar))
         m_UseFilter.ChangeFormat(New TypeFormatInfo(NodeType.BitField))
         m_ZeroCalibrationDone.ChangeFormat(New TypeFormatInfo(NodeType.BitField))
 
@@ -218,7 +218,7 @@ Partial Public Class NeuronChipVavPressureModuleResource
             If Me.ResourceManager.Project.MeasurementSystem = MeasurementSystem.Metric Then
                 Format = New TypeFormatInfo("SNVT_press_p#SI")
             Else
-                Format = New TypeFormatInfo("UNVT_press_p#US_milli", , DirectCast(DevicePlatform.Device, LonDevice).ProgramId)
+                Format = New TypeFormatInfo("UNVT_press_p#US_milli", FileScope.First, DirectCast(DevicePlatform.Device, LonDevice).ProgramId)
             End If
         End If
         ' The Format setter has already updated the pressure unit, so the unit sent below matches
@@ -293,7 +293,7 @@ Partial Public Class NeuronChipVavPressureModuleResource
             ElseIf m_PresureUnit.Value = PressureUnits.InchOfWater Then
                 m_Format = New TypeFormatInfo("SNVT_press_p#US")
             ElseIf m_PresureUnit.Value = PressureUnits.MiliInchOfWater Then
-                m_Format = New TypeFormatInfo("UNVT_press_p#US_milli", , DirectCast(platform.Device, LonDevice).ProgramId)
+                m_Format = New TypeFormatInfo("UNVT_press_p#US_milli", FileScope.First, DirectCast(platform.Device, LonDevice).ProgramId)
             Else
                 m_Format = New TypeFormatInfo("SNVT_press_p#SI")
             End If
@@ -305,11 +305,11 @@ Partial Public Class NeuronChipVavPressureModuleResource
             ' The property with TypeIndex 49 supplies MaxSendTime and the one with 52 supplies
             ' MinSendTime. Refresh pulls the current device value before its bytes are copied.
             u = DirectCast(netvar.GetObjectFromQuery(String.Format("ConfigurationProperties:TypeIndex={0}", 49), False), IConfigurationProperty)
-            u.Refresh()
+            u.Refresh(False)
             m_MaxSendTime.RawValue = u.RawValue
 
             u = DirectCast(netvar.GetObjectFromQuery(String.Format("ConfigurationProperties:TypeIndex={0}", 52), False), IConfigurationProperty)
-            u.Refresh()
+            u.Refresh(False)
             m_MinSendTime.RawValue = u.RawValue
 
 

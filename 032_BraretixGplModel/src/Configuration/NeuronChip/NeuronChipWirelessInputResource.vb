@@ -188,7 +188,7 @@ Namespace Configuration.NeuronChip
 
             Dim info = New UserNodeInfo()
             info.SetSize(2)
-            info.SetType(NodeType.lonShort)
+            info.SetType(NodeType.SignedLong)
             ' Value is a 2-byte lonShort, limited to the signed 16-bit range -32768..32767.
             m_Value = New ScalarTreeNode(Nothing, info, -32768, 32767, 1, -2, 0)
 
@@ -207,7 +207,7 @@ Namespace Configuration.NeuronChip
         End Sub
 
         Protected Overrides Sub InternalSetupResource()
-            ComInputConfig.ChangeFormat(New TypeFormatInfo("UCPTcomInputCfg", FileScope.AllScopes, CType(DevicePlatform.Device, LonDevice).ProgramId))
+            ComInputConfig.ChangeFormat(New TypeFormatInfo("UCPTcomInputCfg", FileScope.First, CType(DevicePlatform.Device, LonDevice).ProgramId))
             Dim inputTypeField As EnumTreeNode = TryCast(ComInputConfig.RootFieldNode.Nodes(NodeIndex.DataSelect), EnumTreeNode)
             If inputTypeField IsNot Nothing Then
                 ' Value 7 (LUX) is added when the device format does not define it, so that a raw

@@ -79,9 +79,9 @@ Namespace Configuration.NeuronChip
         End Sub
 
         Protected Overrides Sub InternalSetupResource()
-            Me.m_ModuleType.ChangeFormat(New TypeFormatInfo(Lon.Drf.NodeType.SnvtWirelessModuleType))
+            Me.m_ModuleType.ChangeFormat(New TypeFormatInfo(Lon.Drf.NodeType.Enumeration))
             Me.m_ModuleID.ChangeFormat(New TypeFormatInfo("SNVT_str_asc"))
-            Me.m_NumberOfButtons.ChangeFormat(New TypeFormatInfo(Lon.Drf.NodeType.SnvtCountInc))
+            Me.m_NumberOfButtons.ChangeFormat(New TypeFormatInfo("SNVT_count_inc"))
 
             If Me.m_SerializedData IsNot Nothing Then
                 ' m_Loading keeps ModulePropertiesChanged from rebuilding on every restored raw

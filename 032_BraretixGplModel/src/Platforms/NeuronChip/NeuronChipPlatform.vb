@@ -162,7 +162,7 @@ Namespace Platforms.NeuronChip
         ''' <summary>
         ''' Date of the last state refresh on the device.
         ''' </summary>
-        Private m_DateOfLastStateRefresh As DateTime
+        Private m_DateOfLastStateRefresh As Date
 
 #End Region
 
@@ -181,9 +181,9 @@ Namespace Platforms.NeuronChip
         ''' <summary>
         ''' Extends the representation of the device associated to this platform.
         ''' </summary>
-        Public Shadows ReadOnly Property Device As DN.Device
+        Public Shadows ReadOnly Property Device As Lon.LonDevice
             Get
-                Return CType(MyBase.Device, DN.Device)
+                Return CType(MyBase.Device, Lon.LonDevice)
             End Get
         End Property
 
@@ -986,7 +986,7 @@ Namespace Platforms.NeuronChip
                 Dim nviModify As Lon.INetworkVariable = CType(Me.Device.GetEntityFromQuery("LonMarkObjects/NetworkVariables:ProgrammaticName=nviModify"), Lon.INetworkVariable)
                 ' The modify variable is reformatted before validation, so a rejected call still
                 ' leaves it in UNVT_modify_val.
-                nviModify.ChangeFormat(New TypeFormatInfo("UNVT_modify_val", FileScope.BuiltInPlatform, CType(Me.Device, Lon.LonDevice).ProgramId), True)
+                nviModify.ChangeFormat(New TypeFormatInfo("UNVT_modify_val", FileScope.First, CType(Me.Device, Lon.LonDevice).ProgramId), True)
                 'CommonValidated.
                 'The 'index' starts at 0 in the UI thus we need to Increase it by one to send it.
                 If index < 0 Or index >= GetMaximumNumberOfResource(resourceType) Then
@@ -1181,7 +1181,7 @@ Namespace Platforms.NeuronChip
         ''' <param name="index">The index.</param>
         ''' <param name="isOutput">if set to <c>true</c> the index is for an output  network variable; otherwise, it's an index for an input network variable.</param>
         ''' <returns>Returns the <see cref="Lon.INetworkVariable">output/input network variable</see> with the specified index.</returns>
-        Public Function GetNetworkVariable(ByVal index As Integer, ByVal isOutput As Boolean) As Lon.INetworkVariable
+        Public Function GetNetworkVariable(ByVal index As Integer, Optional ByVal isOutput As Boolean = False) As Lon.INetworkVariable
             If isOutput Then
                 ' Index is zero-based and padded to two digits: index 0 gives nvoFP_01, index 9
                 ' gives nvoFP_10.
@@ -1318,7 +1318,7 @@ Namespace Platforms.NeuronChip
             ' Apply the new format (New Cinematic Chain) to the ConfigurationProperty, so that now we can access its nodes
             ' and the range.
 
-            Dim newFormat As Lon.TypeFormatInfo = New TypeFormatInfo(formatName, FileScope.BuiltInPlatform, CType(Me.Device, Lon.LonDevice).ProgramId)
+            Dim newFormat As Lon.TypeFormatInfo = New TypeFormatInfo(formatName, FileScope.First, CType(Me.Device, Lon.LonDevice).ProgramId)
 
             ' As the parent variable configuration Property is like an array (everything too). The first node (0) corresponds to
             ' the InternalTime1 constant. We have to set the index relative to the end of the constant to 0, in order to get the 
@@ -1388,7 +1388,7 @@ Namespace Platforms.NeuronChip
 
             ' The "NeuronChipVariableNum1to7" now has the cinematic chain "UNVT_variable_num_1to7" format.
             ' Returns the corresponding node
-            Dim newFormat As Lon.TypeFormatInfo = New TypeFormatInfo(formatNameBis, FileScope.BuiltInPlatform, CType(Me.Device, Lon.LonDevice).ProgramId)
+            Dim newFormat As Lon.TypeFormatInfo = New TypeFormatInfo(formatNameBis, FileScope.First, CType(Me.Device, Lon.LonDevice).ProgramId)
 
             ' get the value, in order to get the right index, as I did a bloc of variables, with an offset to start the index to 1 itstead of 0.
             variableNv.ChangeFormat(newFormat)
@@ -1469,7 +1469,7 @@ Namespace Platforms.NeuronChip
                 Return Nothing
             End If
 
-            formatNameBis = New TypeFormatInfo(nciName, FileScope.BuiltInPlatform, CType(Me.Device, Lon.LonDevice).ProgramId)
+            formatNameBis = New TypeFormatInfo(nciName, FileScope.First, CType(Me.Device, Lon.LonDevice).ProgramId)
 
             'Change Format and get the value, in order to get the right index, as I did a bloc of variables, with an offset to start the index to 1 itstead of 0.
             HardwareIONv.ChangeFormat(formatNameBis)
@@ -1532,7 +1532,7 @@ Namespace Platforms.NeuronChip
                 Return Nothing
             End If
 
-            formatToApply = New TypeFormatInfo(nciName, FileScope.BuiltInPlatform, CType(Me.Device, Lon.LonDevice).ProgramId)
+            formatToApply = New TypeFormatInfo(nciName, FileScope.First, CType(Me.Device, Lon.LonDevice).ProgramId)
             ComInputNv.ChangeFormat(formatToApply)
 
             If Not ComInputNv.RootFieldNode.Nodes Is Nothing AndAlso index < ComInputNv.RootFieldNode.Nodes.Count Then
@@ -1953,7 +1953,7 @@ Namespace Platforms.NeuronChip
 
                 ' check if the necessary values has changed before setting them.
                 If nci IsNot Nothing AndAlso Not String.Equals(nci.Format.FormatName, data, StringComparison.InvariantCultureIgnoreCase) Then
-                    nci.ChangeFormat(New TypeFormatInfo(data, FileScope.BuiltInPlatform, CType(Me.Device, Lon.LonDevice).ProgramId), True)
+                    nci.ChangeFormat(New TypeFormatInfo(data, FileScope.First, CType(Me.Device, Lon.LonDevice).ProgramId), True)
                 End If
 
             Next
@@ -1965,7 +1965,7 @@ Namespace Platforms.NeuronChip
 
                 ' check if the necessary values has changed before setting them.
                 If nci IsNot Nothing AndAlso Not String.Equals(nci.Format.FormatName, data, StringComparison.InvariantCultureIgnoreCase) Then
-                    nci.ChangeFormat(New TypeFormatInfo(data, FileScope.BuiltInPlatform, CType(Me.Device, Lon.LonDevice).ProgramId), True)
+                    nci.ChangeFormat(New TypeFormatInfo(data, FileScope.First, CType(Me.Device, Lon.LonDevice).ProgramId), True)
                 End If
 
             Next
@@ -1998,7 +1998,7 @@ Namespace Platforms.NeuronChip
             Dim subVersionCp As Lon.IConfigurationProperty = CType(CType(Me.Device, Lon.LonDevice).LonMarkObjects("NodeObject").GetObjectFromQuery("ConfigurationProperties:TypeIndex=166", False), Lon.IConfigurationProperty)
 
             ' Force the sub Version to be refreshed from the device.
-            subVersionCp.Refresh()
+            subVersionCp.Refresh(False)
 
             ' Version is built from configuration property 165 as the major part and 166 as the
             ' minor part.
@@ -2054,14 +2054,14 @@ Namespace Platforms.NeuronChip
 
                 ' Throttle for the pollInterval value specified by user
                 Threading.Thread.Sleep(pollInterval)
-                Dim startTime As DateTime = DateTime.Now
+                Dim startTime As Date = Date.Now
                 ' The timeout is kept in whole seconds: 30000 ms gives 30 s, and 1500 ms gives
                 ' only 1 s. A poll sleep can push the total wait past the timeout by up to one
                 ' pollInterval.
                 Dim timeOutDelay As New TimeSpan(0, 0, timeOut \ 1000)
 
                 ' Now check if the device is responsive to a request and that it is not in "ProgrammingFail" state.
-                While DateTime.Now.Subtract(startTime) < timeOutDelay
+                While Date.Now.Subtract(startTime) < timeOutDelay
                     ' Any failure while reading the status is taken as the device still being busy
                     ' and is retried after another pollInterval. Only a NetworkException from the
                     ' two requests above escapes to the outer handler.

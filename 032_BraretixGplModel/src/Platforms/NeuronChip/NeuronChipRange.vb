@@ -75,7 +75,7 @@ Namespace Platforms.NeuronChip
         ''' Scaled = scaleA * 10^scaleB * (raw + scaleC); for example raw 100, A 2, B -1, C 5 gives
         ''' 2 * 0.1 * 105 = 21, stored as Single.
         ''' </summary>
-        Public Sub New(ByVal minRawValue As Double, ByVal maxRawValue As Double, ByVal scaleA As Double, ByVal scaleB As Double, ByVal scaleC As Double)
+        Public Sub New(ByVal minRawValue As Double, ByVal maxRawValue As Double, ByVal scaleA As Double, ByVal scaleB As Double, Optional ByVal scaleC As Double = 0)
             m_MinValueRaw = minRawValue
             MinValue = CType(scaleA * (10 ^ scaleB) * (minRawValue + scaleC), Single)
             m_MaxValueRaw = maxRawValue

@@ -85,7 +85,7 @@ Public Class NeuronChipResourceWriter
             ' output.
             Case Else
                 resourceValue = 0
-                Debug.WriteLine("Resource: " & resource.GetType.FullName)
+                Diagnostics.Debug.WriteLine("Resource: " & resource.GetType.FullName)
         End Select
 
         Return (resourceValue)

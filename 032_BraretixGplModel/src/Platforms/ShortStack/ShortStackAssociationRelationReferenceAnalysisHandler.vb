@@ -25,7 +25,7 @@ Namespace Platforms.ShortStack
 					For Each relation In vavActuatorPositionRelations
                         ' Unless every reference is requested, the scan stops after the first
                         ' reference is found.
-                        If isReferencedFound AndAlso result.Query.Options.Scope <> ReferenceScope.ShowAllReference Then Exit For
+                        If isReferencedFound AndAlso result.Query.Options.Scope <> ReferenceAnalysisScope.AllRefs Then Exit For
 
                         ' A relation can point either way; the end that is a command resource is
                         ' recorded, From before To, with at most one reference per relation.

@@ -127,7 +127,7 @@ Namespace Platforms.ShortStack
 
             Dim spStack As ShortStackPlatform = Platform
             For localDeviceExtensionIndex As Integer = 0 To deviceExtensionNumber - 1
-                Dim scratch As Byte() = spStack.SendPrivateTransferMessage(ExplicitMessageType.Response, PrivateTransferService.GetExternalDeviceDataByType, {deviceExtensionType, localDeviceExtensionIndex})
+                Dim scratch As Byte() = spStack.SendPrivateTransferMessage(ExplicitMessageType.Read, PrivateTransferService.GetExternalDeviceDataByType, {deviceExtensionType, localDeviceExtensionIndex})
                 ' Only a reply of exactly ExtensionsInfoByteSize bytes is kept. Any other length
                 ' sets LegacyService and retries by global index; a legacy reply of the wrong
                 ' length is dropped, so fewer records than the count may be returned.
@@ -136,7 +136,7 @@ Namespace Platforms.ShortStack
                 Else
                     LegacyService = True
                     Dim globalDeviceExtensionIndex As Integer = deviceExtensionBaseIndex - deviceExtensionNumber + localDeviceExtensionIndex
-                    scratch = spStack.SendPrivateTransferMessage(ExplicitMessageType.Response, PrivateTransferService.GetExternalDeviceData, {globalDeviceExtensionIndex})
+                    scratch = spStack.SendPrivateTransferMessage(ExplicitMessageType.Read, PrivateTransferService.GetExternalDeviceData, {globalDeviceExtensionIndex})
                     If scratch.Length = ExtensionsInfoByteSize Then
                         result.AddRange(scratch)
                     End If

@@ -494,7 +494,7 @@ Namespace Platforms.ShortStack
 
 			' Falls back to the "Default" template, so m_DeviceTemplate is not Nothing afterwards
 			' as long as that template is registered.
-			m_DeviceTemplate = ShortStackDeviceTemplateManager.Instance.GetTemplateForModelType(lonService.ProgramId.ToString(Drf.FileScope.PerObject, False))
+			m_DeviceTemplate = ShortStackDeviceTemplateManager.Instance.GetTemplateForModelType(lonService.ProgramId.ToString(Drf.FileScope.Product, False))
 			If m_DeviceTemplate Is Nothing Then
 				m_DeviceTemplate = ShortStackDeviceTemplateManager.Instance.GetTemplateForModelType("Default")
 			End If
@@ -542,7 +542,7 @@ Namespace Platforms.ShortStack
 		End Function
 
 		Public Overloads Function ReadVersionFromDevice(firmwareId As Byte) As Version
-			Dim reply As Byte() = SendPrivateTransferMessage(ExplicitMessageType.Request, PrivateTransferService.GetFirmwareVersion, New Byte() {firmwareId})
+			Dim reply As Byte() = SendPrivateTransferMessage(ExplicitMessageType.Read, PrivateTransferService.GetFirmwareVersion, New Byte() {firmwareId})
 			' A one-byte result is what SendPrivateTransferMessage returns for a reply it does not
 			' accept, so it maps to version 0.0 instead of being parsed as ASCII text.
 			If reply.Length = 1 Then Return New Version("0.0")
@@ -557,7 +557,7 @@ Namespace Platforms.ShortStack
 			' message is sent.
 			If firmwareComponent Is Nothing Then Return String.Empty
 
-			Return Braretix.Shared.Tools.BinaryConverter.ToString(SendPrivateTransferMessage(ExplicitMessageType.Request, PrivateTransferService.RetreiveModelType, New Byte() {CByte(firmwareComponent.VersionId)}), 16, Braretix.Shared.Tools.Endianness.LittleEndian)
+			Return Braretix.Shared.Tools.BinaryConverter.ToString(SendPrivateTransferMessage(ExplicitMessageType.Read, PrivateTransferService.RetreiveModelType, New Byte() {CByte(firmwareComponent.VersionId)}), 16, Braretix.Shared.Tools.Endianness.LittleEndian)
 		End Function
 
 		Private Sub VerifyModelType()
@@ -663,13 +663,13 @@ Namespace Platforms.ShortStack
 			Select Case request
 				Case Lon.Drf.ObjectRequest.Disabled
 					Return ShortStackProgramState.Halted
-				Case Lon.Drf.ObjectRequest.EnabledNormal
+				Case Lon.Drf.ObjectRequest.Enable
 					Return ShortStackProgramState.Running
-				Case Lon.Drf.ObjectRequest.EnabledInitOnly
+				Case Lon.Drf.ObjectRequest.Restart
 					Return ShortStackProgramState.Running
-				Case Lon.Drf.ObjectRequest.EnabledInitCompleted
+				Case Lon.Drf.ObjectRequest.CommitDownload
 					Return ShortStackProgramState.Running
-				Case Lon.Drf.ObjectRequest.EnableOutputs
+				Case Lon.Drf.ObjectRequest.PrepareDownload
 					Return ShortStackProgramState.Idle
 			End Select
 			' Requests not listed return the zero value of ShortStackProgramState.
@@ -677,7 +677,7 @@ Namespace Platforms.ShortStack
 		End Function
 
 		Public Function ReadHardwareIdentifierFromDevice() As String
-			Return Braretix.Shared.Tools.BinaryConverter.ToString(SendPrivateTransferMessage(ExplicitMessageType.Request, PrivateTransferService.GetHardwareID, New Byte() {2}), 16, Braretix.Shared.Tools.Endianness.LittleEndian)
+			Return Braretix.Shared.Tools.BinaryConverter.ToString(SendPrivateTransferMessage(ExplicitMessageType.Read, PrivateTransferService.GetHardwareID, New Byte() {2}), 16, Braretix.Shared.Tools.Endianness.LittleEndian)
 		End Function
 
 		Protected Overrides Sub InternalDispose()
@@ -703,7 +703,7 @@ Namespace Platforms.ShortStack
 			For constantIndex = 0 To max - 1
 				resource = GetNciForConstant(constantIndex, GetType(ShortStackEnumConstantCommonResource), formatToApply)
 				If resource IsNot Nothing AndAlso Not String.Equals(resource.Format.FormatName, formatToApply, StringComparison.InvariantCultureIgnoreCase) Then
-					resource.ChangeFormat(New TypeFormatInfo(formatToApply, Drf.FileScope.Default, lonService.ProgramId), True)
+					resource.ChangeFormat(New TypeFormatInfo(formatToApply, Drf.FileScope.First, lonService.ProgramId), True)
 				End If
 			Next
 
@@ -713,7 +713,7 @@ Namespace Platforms.ShortStack
 			For constantIndex = 0 To max - 1
 				resource = GetNciForConstant(constantIndex, GetType(ShortStackNumericConstantCommonResource), formatToApply)
 				If resource IsNot Nothing AndAlso Not String.Equals(resource.Format.FormatName, formatToApply, StringComparison.InvariantCultureIgnoreCase) Then
-					resource.ChangeFormat(New TypeFormatInfo(formatToApply, Drf.FileScope.Default, lonService.ProgramId), True)
+					resource.ChangeFormat(New TypeFormatInfo(formatToApply, Drf.FileScope.First, lonService.ProgramId), True)
 				End If
 			Next
 
@@ -723,7 +723,7 @@ Namespace Platforms.ShortStack
 			For constantIndex = 0 To max - 1
 				resource = GetNciForConstant(constantIndex, GetType(ShortStackBooleanConstantCommonResource), formatToApply)
 				If resource IsNot Nothing AndAlso Not String.Equals(resource.Format.FormatName, formatToApply, StringComparison.InvariantCultureIgnoreCase) Then
-					resource.ChangeFormat(New TypeFormatInfo(formatToApply, Drf.FileScope.Default, lonService.ProgramId), True)
+					resource.ChangeFormat(New TypeFormatInfo(formatToApply, Drf.FileScope.First, lonService.ProgramId), True)
 				End If
 			Next
 		End Sub
@@ -793,7 +793,7 @@ Namespace Platforms.ShortStack
 
 			data(6) = &H0 'The Pointer Format
 
-			data = SendPrivateTransferMessage(ExplicitMessageType.Request, PrivateTransferService.ReadWriteMemoryElement, data)
+			data = SendPrivateTransferMessage(ExplicitMessageType.Read, PrivateTransferService.ReadWriteMemoryElement, data)
 			If data IsNot Nothing Then
 				Return Braretix.Shared.Tools.BinaryConverter.ToSingle(data, 7, Braretix.Shared.Tools.Endianness.LittleEndian)
 			End If

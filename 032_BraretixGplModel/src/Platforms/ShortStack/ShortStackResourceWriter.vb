@@ -255,7 +255,7 @@ Namespace Platforms.ShortStack
             If (resource.ResourceFormat IsNot Nothing) Then
                 WriteResourceFormat(resource.ResourceFormat)
             Else
-                If resource.ObjectType.Value = Configuration.ShortStack.LightOutputObjectType.Light Then
+                If resource.ObjectType.Value = Configuration.ShortStack.ShortStackObjectType.Binary Then
                     WriteResourceFormat(New Shapes.Blocks.BooleanFormat("ON", "OFF"))
                 Else
                     WriteResourceFormat(New Shapes.Blocks.EngineeringUnitsFormat(Units.EngineeringUnits.Percent))
@@ -370,8 +370,8 @@ Namespace Platforms.ShortStack
                 ' Only the two Receive-NCI modes set write access; every other mode and resource
                 ' type leaves it off.
                 Select Case CType(resource, ShortStackNetworkVariableInputResource).Mode.Value
-                    Case ShortStackNetworkVariableInputMode.ReceiveNciNvNeverRejectOnDecodeError,
-                        ShortStackNetworkVariableInputMode.ReceiveNciNvRejectOnDecodeError
+                    Case ShortStackNetworkVariableInputMode.StandardNci,
+                        ShortStackNetworkVariableInputMode.ApplicationSpecificNci
                         nciPoint = True
                 End Select
             End If
@@ -501,11 +501,11 @@ Namespace Platforms.ShortStack
 
                         Else
                             Dim TypeRootNode As Network.Data.Lon.Drf.TreeNodeBase = fieldFormatInfo.TypeRootNode.GetNodeFromPath(nvFieldName)
-                            unit = Network.Data.Lon.LonUnitMappingManager.GetUnit(TypeRootNode.NodeInfo.LangUnitIndex, TypeRootNode.NodeInfo.LangUnitScope, TypeRootNode.NodeInfo.ProgramId)
+                            unit = Network.Data.Lon.LonUnitMappingManager.GetUnit(TypeRootNode.NodeInfo.LangUnitIndex, CType(TypeRootNode.NodeInfo.LangUnitScope, Network.Data.Lon.Drf.FileScope), TypeRootNode.NodeInfo.ProgramId)
                             unitString = TypeRootNode.Units
                         End If
                     Else
-                        unit = Network.Data.Lon.LonUnitMappingManager.GetUnit(nvType.TypeRootNode.NodeInfo.LangUnitIndex, nvType.TypeRootNode.NodeInfo.LangUnitScope, nvType.TypeRootNode.NodeInfo.ProgramId)
+                        unit = Network.Data.Lon.LonUnitMappingManager.GetUnit(nvType.TypeRootNode.NodeInfo.LangUnitIndex, CType(nvType.TypeRootNode.NodeInfo.LangUnitScope, Network.Data.Lon.Drf.FileScope), nvType.TypeRootNode.NodeInfo.ProgramId)
                         unitString = nvType.TypeRootNode.Units
                     End If
 

@@ -30,8 +30,8 @@ Namespace Platforms.ShortStack
             ' The log sits beside the template, e.g. a.Xdt gives a.log.
             Dim logFilePath As String = System.IO.Path.ChangeExtension(xdtFilePath, "log")
             Dim project As Project = Me.LoadProject(programId, gfxFilePath)
-            Dim dic As SortedDictionary(Of String, String) = Nothing
-            If trackingChanges Then dic = New SortedDictionary(Of String, String)
+            Dim dic As SortedDictionary(Of Integer, String) = Nothing
+            If trackingChanges Then dic = New SortedDictionary(Of Integer, String)
             If Me.UpdateData(project, xifManager, dic) Then
                 Me.SaveCompressedDeviceTemplate(xifManager, xdtFilePath, internalFileName)
                 Me.RegisterChanges(dic, logFilePath, String.Format("Date: {3}{2}Source gfx file: '{0}'{2}Xif PID '{1}'{2}", gfxFilePath, programId, System.Environment.NewLine, System.DateTime.Now.ToString()))
@@ -50,7 +50,7 @@ Namespace Platforms.ShortStack
         ''' Entries come out in key order because the dictionary is sorted; an empty dictionary
         ''' still writes a log saying no change was found.
         ''' </summary>
-        Private Sub RegisterChanges(ByVal dic As SortedDictionary(Of String, String), ByVal fileName As String, ByVal header As String)
+        Private Sub RegisterChanges(ByVal dic As SortedDictionary(Of Integer, String), ByVal fileName As String, ByVal header As String)
             If dic IsNot Nothing AndAlso Not String.IsNullOrEmpty(fileName) Then
                 Dim logs As String = header
                 If dic.Count > 0 Then
@@ -235,7 +235,7 @@ Namespace Platforms.ShortStack
         ''' shown in a message box and skipped; a format failure or any other error is logged and
         ''' rethrown, stopping the update.
         ''' </summary>
-        Private Function UpdateData(ByVal project As Project, ByVal xifManager As Xif.XifManager, ByVal dic As SortedDictionary(Of String, String)) As Boolean
+        Private Function UpdateData(ByVal project As Project, ByVal xifManager As Xif.XifManager, ByVal dic As SortedDictionary(Of Integer, String)) As Boolean
             Dim result As Boolean = False
 
 #Region "Configuration Properties"
@@ -256,7 +256,7 @@ Namespace Platforms.ShortStack
                     If TypeOf resource Is INetworkVariableChangeableName Then
                         For Each nvAndName As KeyValuePair(Of INetworkVariable, String) In CType(resource, INetworkVariableChangeableName).GetNetworkVariablesWithNames
                             Try
-                                xifManager.XifBuilder.SetNetworkVariableDisplayName(nvAndName.Key.LonMarkObject.Name, nvAndName.Key.ProgrammaticName, nvAndName.Value, dic)
+                                xifManager.XifBuilder.SetNetworkVariableDisplayName(nvAndName.Key.LonMarkObject.Name, nvAndName.Key.ProgrammaticName, nvAndName.Value, nvAndName.Key.Format, dic)
                             Catch ex As Exception
                                 MessageBox.Show(ex.ToString)
                             End Try

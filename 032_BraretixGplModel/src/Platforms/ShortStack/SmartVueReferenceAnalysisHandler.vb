@@ -41,7 +41,7 @@ Namespace Platforms.ShortStack
                 For Each smartVue In allDestResources
                     ' The early exit is checked per module, so the module where the first match
                     ' was found contributes all of its bindings.
-                    If isReferencedFound = True AndAlso result.Query.Options.Scope <> ReferenceScope.ShowAllReference Then
+                    If isReferencedFound = True AndAlso result.Query.Options.Scope <> ReferenceAnalysisScope.AllRefs Then
                         Exit For
                     End If
 
