@@ -23,13 +23,6 @@ Namespace Configuration.NeuronChip
         ''' </summary>
         Public Const PidConfigurationSize As Integer = 15
 
-        ''' <summary>
-        ''' Values of the Reversed property (the action of the PID).
-        ''' </summary>
-        Public Enum PidType
-            Reversed = 1
-        End Enum
-
 #Region "Property definitions"
         Public ReadOnly Property ProportionalBand() As UnboundConfigurationProperty
             Get
