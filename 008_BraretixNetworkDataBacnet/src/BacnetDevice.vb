@@ -180,7 +180,7 @@ Partial Public Class BacnetDevice
 	''' <summary>
 	''' The BACnet MAC address of the device.
 	''' </summary>
-	Public ReadOnly Property MacAddress As Byte()
+	Public ReadOnly Property MacAddress As Byte() Implements IBacnetService.MacAddress
 		Get
 			Return Me.m_MacAddress
 		End Get
@@ -189,7 +189,7 @@ Partial Public Class BacnetDevice
 	''' <summary>
 	''' The device id, known as the 'device instance' in the BACnet specifications.
 	''' </summary>
-	Public ReadOnly Property DeviceInstance As Integer
+	Public ReadOnly Property DeviceInstance As Integer Implements IBacnetService.DeviceInstance
 		Get
 			Return Me.m_DeviceInstance
 		End Get

@@ -94,4 +94,11 @@ Public Enum ObjectType
     <MapToStandardObject(GetType(TrendLog))>
     <Description("Trend Log")> TrendLog = 20
 
+    ''' <summary>
+    ''' Proprietary type (first code of the proprietary range) that an external point's device
+    ''' identifier takes when it is not the current device.
+    ''' </summary>
+    <Description("Module")>
+    [Module] = 128
+
 End Enum

@@ -15,6 +15,10 @@ Public Interface IBacnetService
 
     ReadOnly Property LocalDeviceId As Integer
 
+    ReadOnly Property DeviceInstance As Integer
+
+    ReadOnly Property MacAddress As Byte()
+
     Function GetObject(Of T As StandardBacnetObject)(instanceId As Integer) As T
 
     Function GetObject(identifier As ObjectIdentifier) As StandardBacnetObject

@@ -203,6 +203,13 @@ Namespace Units
             Return Nothing
         End Function
 
+        ''' <summary>
+        ''' For callers holding a numeric unit code (a BACnet units property value).
+        ''' </summary>
+        Public Shared Function GetUnit(id As Double) As Unit
+            Return GetUnit(CType(CInt(id), EngineeringUnits))
+        End Function
+
         Public Shared Function GetUnit(name As String) As Unit
             Dim returnValue As Unit = Nothing
 

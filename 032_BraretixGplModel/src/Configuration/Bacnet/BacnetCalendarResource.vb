@@ -547,7 +547,7 @@ Namespace Configuration.Bacnet
 
             Me.ObjectType.Value = 0
             Me.ObjectName.Value = "DifferentialPressure"
-            Me.ObjectUnit.Value = Network.Data.Bacnet.EngineeringUnits.NoUnits
+            Me.ObjectUnit.Value = Network.Data.Units.EngineeringUnits.NoUnits
             Me.Visible.IncludeInBinaryStream = False
             Me.Visible.Value = True
             Me.CovMinSendTime.Value = 5
@@ -574,7 +574,7 @@ Namespace Configuration.Bacnet
 
             ' ResourceFormat follows ObjectUnit on every save; NoUnits leaves the resource with no
             ' format.
-            If Me.ObjectUnit.Value <> Network.Data.Bacnet.EngineeringUnits.NoUnits Then
+            If Me.ObjectUnit.Value <> Network.Data.Units.EngineeringUnits.NoUnits Then
                 Me.ResourceFormat = New EngineeringUnitsFormat(Network.Data.Units.UnitsManager.GetUnit(ObjectUnit.Value))
             Else
                 Me.ResourceFormat = Nothing
@@ -593,9 +593,9 @@ Namespace Configuration.Bacnet
                 Me.CovIncrement.Save()
 
                 If Me.Project.MeasurementSystem = Network.Data.MeasurementSystem.Metric Then
-                    Me.ObjectUnit.Value = Network.Data.Bacnet.EngineeringUnits.PascalUnit
+                    Me.ObjectUnit.Value = Network.Data.Units.EngineeringUnits.PascalUnit
                 Else
-                    Me.ObjectUnit.Value = Network.Data.Bacnet.EngineeringUnits.InchesOfWater
+                    Me.ObjectUnit.Value = Network.Data.Units.EngineeringUnits.InchesOfWater
                 End If
                 Me.ObjectUnit.Save()
             End If
@@ -622,7 +622,7 @@ Namespace Configuration.Bacnet
             ' and have different ids. For example, 1 Pa becomes about 0.004 inH2O, since 1 inH2O
             ' is about 249 Pa. A unit from another group replaces the old one and the number is
             ' kept unchanged. The notify at the end runs on every path.
-            If Me.ObjectUnit.Value = Network.Data.Bacnet.EngineeringUnits.NoUnits Then
+            If Me.ObjectUnit.Value = Network.Data.Units.EngineeringUnits.NoUnits Then
                 Me.CovIncrement.SetBaseUnits(Nothing)
             Else
                 Dim unit = Network.Data.Units.UnitsManager.GetUnit(Me.ObjectUnit.Value)
@@ -643,9 +643,9 @@ Namespace Configuration.Bacnet
             'Other units are not exposed to the user so it is not necessary to convert everything.
             If (Me.CovIncrement.Units IsNot Nothing) AndAlso (Me.CovIncrement.Units.Group.Name = "Pressure") Then
                 If Me.Project.MeasurementSystem = Network.Data.MeasurementSystem.Metric Then
-                    Me.ObjectUnit.Value = Network.Data.Bacnet.EngineeringUnits.PascalUnit
+                    Me.ObjectUnit.Value = Network.Data.Units.EngineeringUnits.PascalUnit
                 Else
-                    Me.ObjectUnit.Value = Network.Data.Bacnet.EngineeringUnits.InchesOfWater
+                    Me.ObjectUnit.Value = Network.Data.Units.EngineeringUnits.InchesOfWater
                 End If
                 Me.ObjectUnit.Save()
             End If
@@ -780,8 +780,8 @@ Namespace Configuration.Bacnet
             Me.ActuatorSetpoint.ObjectType.Value = 0
             Me.ActuatorSetpoint.Visible.Value = True
             ' Both position and command are expressed in percent.
-            Me.ActuatorPosition.ObjectUnit.Value = Network.Data.Bacnet.EngineeringUnits.Percent
-            Me.ActuatorSetpoint.ObjectUnit.Value = Network.Data.Bacnet.EngineeringUnits.Percent
+            Me.ActuatorPosition.ObjectUnit.Value = Network.Data.Units.EngineeringUnits.Percent
+            Me.ActuatorSetpoint.ObjectUnit.Value = Network.Data.Units.EngineeringUnits.Percent
 
             Me.DefaultValue.Value = 50
 

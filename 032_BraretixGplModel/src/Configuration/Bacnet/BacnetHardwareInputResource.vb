@@ -855,11 +855,11 @@ Namespace Configuration.Bacnet
         Public Overrides Function GetObjectIdentifier() As ObjectIdentifier
             Select Case GetObjectType()
                 Case BacnetObjectType.Binary
-                    Return New ObjectIdentifier(Global.Braretix.Network.Data.Bacnet.ObjectType.binary_input, GetObjectInstanceId())
+                    Return New ObjectIdentifier(Global.Braretix.Network.Data.Bacnet.ObjectType.BinaryInput, GetObjectInstanceId())
                 Case BacnetObjectType.MultiState
-                    Return New ObjectIdentifier(Global.Braretix.Network.Data.Bacnet.ObjectType.multi_state_input, GetObjectInstanceId())
+                    Return New ObjectIdentifier(Global.Braretix.Network.Data.Bacnet.ObjectType.MultiStateInput, GetObjectInstanceId())
                 Case Else
-                    Return New ObjectIdentifier(Global.Braretix.Network.Data.Bacnet.ObjectType.analog_input, GetObjectInstanceId())
+                    Return New ObjectIdentifier(Global.Braretix.Network.Data.Bacnet.ObjectType.AnalogInput, GetObjectInstanceId())
             End Select
         End Function
 

@@ -195,11 +195,11 @@ Namespace Configuration.Bacnet
             ' Any type other than Binary or MultiState maps to an analog input.
             Select Case GetObjectType()
                 Case BacnetObjectType.Binary
-                    Return New ObjectIdentifier(Braretix.Network.Data.Bacnet.ObjectType.Binary_Input, _ObjectInstanceIdOffset + Me.Index + 1)
+                    Return New ObjectIdentifier(Braretix.Network.Data.Bacnet.ObjectType.BinaryInput, _ObjectInstanceIdOffset + Me.Index + 1)
                 Case BacnetObjectType.MultiState
-                    Return New ObjectIdentifier(Braretix.Network.Data.Bacnet.ObjectType.Multi_State_Input, _ObjectInstanceIdOffset + Me.Index + 1)
+                    Return New ObjectIdentifier(Braretix.Network.Data.Bacnet.ObjectType.MultiStateInput, _ObjectInstanceIdOffset + Me.Index + 1)
                 Case Else
-                    Return New ObjectIdentifier(Braretix.Network.Data.Bacnet.ObjectType.Analog_Input, _ObjectInstanceIdOffset + Me.Index + 1)
+                    Return New ObjectIdentifier(Braretix.Network.Data.Bacnet.ObjectType.AnalogInput, _ObjectInstanceIdOffset + Me.Index + 1)
             End Select
         End Function
 

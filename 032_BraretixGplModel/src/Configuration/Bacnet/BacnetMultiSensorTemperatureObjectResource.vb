@@ -139,13 +139,13 @@ Namespace Configuration.Bacnet
       Select Case GetObjectType()
 
         Case BacnetObjectType.Binary
-          Return New ObjectIdentifier(Braretix.Network.Data.Bacnet.ObjectType.BINARY_INPUT, ObjectInstanceIdOffset + Index * IndexOffsetMultiplier)
+          Return New ObjectIdentifier(Braretix.Network.Data.Bacnet.ObjectType.BinaryInput, ObjectInstanceIdOffset + Index * IndexOffsetMultiplier)
 
         Case BacnetObjectType.MultiState
-          Return New ObjectIdentifier(Braretix.Network.Data.Bacnet.ObjectType.MULTI_STATE_INPUT, ObjectInstanceIdOffset + Index * IndexOffsetMultiplier)
+          Return New ObjectIdentifier(Braretix.Network.Data.Bacnet.ObjectType.MultiStateInput, ObjectInstanceIdOffset + Index * IndexOffsetMultiplier)
 
         Case Else
-          Return New ObjectIdentifier(Braretix.Network.Data.Bacnet.ObjectType.ANALOG_INPUT, ObjectInstanceIdOffset + Index * IndexOffsetMultiplier)
+          Return New ObjectIdentifier(Braretix.Network.Data.Bacnet.ObjectType.AnalogInput, ObjectInstanceIdOffset + Index * IndexOffsetMultiplier)
       End Select
 
     End Function

@@ -111,7 +111,7 @@ Namespace Configuration.Bacnet
 
             ' Runs after the base copy. It renames the objects related to this resource, not to
             ' the target, using the target's Index.
-            Dim resourceAttribute As ComponentModel.DescriptionAttribute = CType(Attribute.GetCustomAttribute(Me.GetType(), GetType(ComponentModel.DescriptionAttribute), False), ComponentModel.DescriptionAttribute)
+            Dim resourceAttribute As System.ComponentModel.DescriptionAttribute = CType(Attribute.GetCustomAttribute(Me.GetType(), GetType(System.ComponentModel.DescriptionAttribute), False), System.ComponentModel.DescriptionAttribute)
 
             Dim temperatureObjResource As BacnetObjectResource = GetTemperatureObjectResource()
             ' The description is inserted as regex text and must contain no regex metacharacters
@@ -198,7 +198,7 @@ Namespace Configuration.Bacnet
             ' the same type are ignored.
             If GetRelationsAsSource(GetType(BacnetSmartButtonTemperatureObjectResource)).Count = 0 Then
 
-                Dim resourceAttribute As ComponentModel.DescriptionAttribute = CType(Attribute.GetCustomAttribute(Me.GetType(), GetType(ComponentModel.DescriptionAttribute), False), ComponentModel.DescriptionAttribute)
+                Dim resourceAttribute As System.ComponentModel.DescriptionAttribute = CType(Attribute.GetCustomAttribute(Me.GetType(), GetType(System.ComponentModel.DescriptionAttribute), False), System.ComponentModel.DescriptionAttribute)
                 ' Any measurement system other than Si gets Fahrenheit. Bit 4 of Options is
                 ' instead keyed on Imperial.
                 Dim unit As Network.Data.Units.EngineeringUnits = CType(IIf(Me.Project.MeasurementSystem = Network.Data.MeasurementSystem.Metric, Network.Data.Units.EngineeringUnits.DegreesCelsius, Network.Data.Units.EngineeringUnits.DegreesFahrenheit), Network.Data.Units.EngineeringUnits)
@@ -226,7 +226,7 @@ Namespace Configuration.Bacnet
 
             If GetRelationsAsSource(GetType(BacnetSmartButtonDigitalInput1ObjectResource)).Count = 0 Then
 
-                Dim resourceAttribute As ComponentModel.DescriptionAttribute = CType(Attribute.GetCustomAttribute(Me.GetType(), GetType(ComponentModel.DescriptionAttribute), False), ComponentModel.DescriptionAttribute)
+                Dim resourceAttribute As System.ComponentModel.DescriptionAttribute = CType(Attribute.GetCustomAttribute(Me.GetType(), GetType(System.ComponentModel.DescriptionAttribute), False), System.ComponentModel.DescriptionAttribute)
                 digitalInput1Object = Me.ResourceManager.CreateInactiveResource(GetType(BacnetSmartButtonDigitalInput1ObjectResource), Index)
                 digitalInput1Object.ObjectName.Value = String.Format("{0} {1} Digital Input 1", resourceAttribute.Description, Index + 1)
                 digitalInput1Object.Visible.Value = Index >= 0
@@ -247,7 +247,7 @@ Namespace Configuration.Bacnet
 
             If GetRelationsAsSource(GetType(BacnetSmartButtonDigitalInput2ObjectResource)).Count = 0 Then
 
-                Dim resourceAttribute As ComponentModel.DescriptionAttribute = CType(Attribute.GetCustomAttribute(Me.GetType(), GetType(ComponentModel.DescriptionAttribute), False), ComponentModel.DescriptionAttribute)
+                Dim resourceAttribute As System.ComponentModel.DescriptionAttribute = CType(Attribute.GetCustomAttribute(Me.GetType(), GetType(System.ComponentModel.DescriptionAttribute), False), System.ComponentModel.DescriptionAttribute)
                 digitalInput2Object = Me.ResourceManager.CreateInactiveResource(GetType(BacnetSmartButtonDigitalInput2ObjectResource), Index)
                 digitalInput2Object.ObjectName.Value = String.Format("{0} {1} Digital Input 2", resourceAttribute.Description, Index + 1)
                 digitalInput2Object.Visible.Value = Index >= 0
@@ -267,7 +267,7 @@ Namespace Configuration.Bacnet
             Dim digitalInput3Object As BacnetSmartButtonDigitalInput3ObjectResource
             If GetRelationsAsSource(GetType(BacnetSmartButtonDigitalInput3ObjectResource)).Count = 0 Then
 
-                Dim resourceAttribute As ComponentModel.DescriptionAttribute = CType(Attribute.GetCustomAttribute(Me.GetType(), GetType(ComponentModel.DescriptionAttribute), False), ComponentModel.DescriptionAttribute)
+                Dim resourceAttribute As System.ComponentModel.DescriptionAttribute = CType(Attribute.GetCustomAttribute(Me.GetType(), GetType(System.ComponentModel.DescriptionAttribute), False), System.ComponentModel.DescriptionAttribute)
                 digitalInput3Object = Me.ResourceManager.CreateInactiveResource(GetType(BacnetSmartButtonDigitalInput3ObjectResource), Index)
                 digitalInput3Object.ObjectName.Value = String.Format("{0} {1} Digital Input 3", resourceAttribute.Description, Index + 1)
                 digitalInput3Object.Visible.Value = Index >= 0
@@ -286,7 +286,7 @@ Namespace Configuration.Bacnet
             Dim digitalInput4Object As BacnetSmartButtonDigitalInput4ObjectResource
             If GetRelationsAsSource(GetType(BacnetSmartButtonDigitalInput4ObjectResource)).Count = 0 Then
 
-                Dim resourceAttribute As ComponentModel.DescriptionAttribute = CType(Attribute.GetCustomAttribute(Me.GetType(), GetType(ComponentModel.DescriptionAttribute), False), ComponentModel.DescriptionAttribute)
+                Dim resourceAttribute As System.ComponentModel.DescriptionAttribute = CType(Attribute.GetCustomAttribute(Me.GetType(), GetType(System.ComponentModel.DescriptionAttribute), False), System.ComponentModel.DescriptionAttribute)
                 digitalInput4Object = Me.ResourceManager.CreateInactiveResource(GetType(BacnetSmartButtonDigitalInput4ObjectResource), Index)
                 digitalInput4Object.ObjectName.Value = String.Format("{0} {1} Digital Input 4", resourceAttribute.Description, Index + 1)
                 digitalInput4Object.Visible.Value = Index >= 0
@@ -482,10 +482,10 @@ Namespace Configuration.Bacnet
                     ' Instance number is 4005 + Index * 100, e.g. Index 0 gives 4005 and Index 2
                     ' gives 4205. To stay within 0x3FFFFF (4,194,303), Index must not exceed
                     ' 41902.
-                    Return New Network.Data.Bacnet.ObjectIdentifier(Network.Data.Bacnet.ObjectType.BINARY_INPUT, ObjectInstanceIdOffset + (Me.Index * IndexOffsetMultiplier))
+                    Return New Network.Data.Bacnet.ObjectIdentifier(Network.Data.Bacnet.ObjectType.BinaryInput, ObjectInstanceIdOffset + (Me.Index * IndexOffsetMultiplier))
 
                 Case BacnetObjectType.MultiState
-                    Return New Network.Data.Bacnet.ObjectIdentifier(Network.Data.Bacnet.ObjectType.MULTI_STATE_INPUT, ObjectInstanceIdOffset + (Me.Index * IndexOffsetMultiplier))
+                    Return New Network.Data.Bacnet.ObjectIdentifier(Network.Data.Bacnet.ObjectType.MultiStateInput, ObjectInstanceIdOffset + (Me.Index * IndexOffsetMultiplier))
 
                 Case Else
                     ' Any other object kind falls back to type 0 with the same instance number.

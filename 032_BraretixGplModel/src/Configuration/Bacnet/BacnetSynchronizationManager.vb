@@ -667,11 +667,11 @@ Namespace Configuration.Bacnet
                             Case 0 ' Analog value
                                 ' Analog values are written as Single, so the Double default loses
                                 ' precision on the device.
-                                service.WriteObjectProperty(deviceObjectIdentifier, PropertyIdentifier.PRESENT_VALUE, CSng(objectValueResource.DefaultValue.Value))
+                                service.WriteObjectProperty(deviceObjectIdentifier, PropertyIdentifier.PresentValue, CSng(objectValueResource.DefaultValue.Value))
                             Case 1 ' Binary value
-                                service.WriteObjectProperty(deviceObjectIdentifier, PropertyIdentifier.PRESENT_VALUE, CType(objectValueResource.DefaultValue.Value, BinaryPV))
+                                service.WriteObjectProperty(deviceObjectIdentifier, PropertyIdentifier.PresentValue, CType(objectValueResource.DefaultValue.Value, BinaryPV))
                             Case 2 ' Multi-state value
-                                service.WriteObjectProperty(deviceObjectIdentifier, PropertyIdentifier.PRESENT_VALUE, CType(objectValueResource.DefaultValue.Value, UInt32))
+                                service.WriteObjectProperty(deviceObjectIdentifier, PropertyIdentifier.PresentValue, CType(objectValueResource.DefaultValue.Value, UInt32))
                         End Select
                     Catch ex As Exception
                         ' A failing write is logged at Trace only, and the loop continues with the
@@ -716,11 +716,11 @@ Namespace Configuration.Bacnet
                 Try
                     Select Case objectValueResource.ObjectType.Value
                         Case 0 ' Analog value
-                            objectValueResource.DefaultValue.Value = CDbl(service.ReadObjectProperty(deviceObjectIdentifier, PropertyIdentifier.PRESENT_VALUE, GetType(Single)))
+                            objectValueResource.DefaultValue.Value = CDbl(service.ReadObjectProperty(deviceObjectIdentifier, PropertyIdentifier.PresentValue, GetType(Single)))
                         Case 1 ' Binary value
-                            objectValueResource.DefaultValue.Value = CDbl(service.ReadObjectProperty(deviceObjectIdentifier, PropertyIdentifier.PRESENT_VALUE, GetType(BinaryPV)))
+                            objectValueResource.DefaultValue.Value = CDbl(service.ReadObjectProperty(deviceObjectIdentifier, PropertyIdentifier.PresentValue, GetType(BinaryPV)))
                         Case 2 ' Multi-state value
-                            objectValueResource.DefaultValue.Value = CDbl(service.ReadObjectProperty(deviceObjectIdentifier, PropertyIdentifier.PRESENT_VALUE, GetType(UInt32)))
+                            objectValueResource.DefaultValue.Value = CDbl(service.ReadObjectProperty(deviceObjectIdentifier, PropertyIdentifier.PresentValue, GetType(UInt32)))
                     End Select
 
                     ' The object is saved only after a read succeeds, so a failed read leaves the

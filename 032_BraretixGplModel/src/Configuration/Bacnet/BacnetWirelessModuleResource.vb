@@ -131,7 +131,7 @@ Namespace Configuration.Bacnet
 
             Dim deviceInputInfos As List(Of EnOceanDeviceInputInfo) = moduleInfo.DeviceInputs
 
-            For Each info In deviceInputInfos
+            For Each info As EnOceanDeviceInputInfo In deviceInputInfos
                 ' If repeatTime exists then it acts as a multiplecates for repeted inputs
                 Dim intputCpunt As Integer = 1 'default oneinstance of the input 
                 ' A RepeatTime of 1 or less, including zero or negative values, gives one

@@ -49,7 +49,7 @@ Public Class BacnetAnalogValueResourceViewModel
 
     Public Overrides ReadOnly Property ObjectType As ObjectType
         Get
-            Return ObjectType.PropertyAnalogValue
+            Return ObjectType.AnalogValue
         End Get
     End Property
 

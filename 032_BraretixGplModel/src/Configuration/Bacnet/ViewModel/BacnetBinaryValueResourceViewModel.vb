@@ -28,7 +28,7 @@ Public Class BacnetBinaryValueResourceViewModel
 
     Public Overrides ReadOnly Property ObjectType As ObjectType
         Get
-            Return ObjectType.PropertyBinaryValue
+            Return ObjectType.BinaryValue
         End Get
     End Property
 

@@ -35,7 +35,7 @@ Namespace Configuration.Bacnet.ViewModel
 
         Protected ReadOnly Property ConfigurableObjectTypes As ObjectType()
             Get
-                Return {ObjectType.Binary_Output, ObjectType.Analog_Output}
+                Return {ObjectType.BinaryOutput, ObjectType.AnalogOutput}
             End Get
         End Property
 
@@ -46,9 +46,9 @@ Namespace Configuration.Bacnet.ViewModel
                 If SignalType.Value = OutputSignalType.Digital _
                     OrElse SignalType.Value = OutputSignalType.Floating _
                     OrElse SignalType.Value = OutputSignalType.Pulse Then
-                    Return ObjectType.Binary_Output
+                    Return ObjectType.BinaryOutput
                 Else
-                    Return ObjectType.Analog_Output
+                    Return ObjectType.AnalogOutput
                 End If
             End Get
         End Property
@@ -567,7 +567,7 @@ Namespace Configuration.Bacnet.ViewModel
         Public Function GetFloatingResource() As BacnetFloatingOutputResource
             Dim floatingResourceUsageInfos = ModelResource.Project.ResourceManager.GetResources(GetType(BacnetFloatingOutputResource), True)
 
-            For Each info In floatingResourceUsageInfos
+            For Each info As ResourceUsageInfo In floatingResourceUsageInfos
                 Dim floatingRes = DirectCast(info, BacnetFloatingOutputResource)
 
                 ' The first floating resource whose open or close output equals this resource's

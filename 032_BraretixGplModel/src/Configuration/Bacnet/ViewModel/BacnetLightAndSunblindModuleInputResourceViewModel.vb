@@ -100,7 +100,7 @@ Namespace Configuration.Bacnet.ViewModel
         ''' </summary>
         Public ReadOnly Property ObjectType As ObjectType
             Get
-                Return Bacnet.ObjectType.MultiStateInput
+                Return ObjectType.MultiStateInput
             End Get
         End Property
 

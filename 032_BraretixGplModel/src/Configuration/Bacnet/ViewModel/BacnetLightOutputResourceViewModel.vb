@@ -158,7 +158,7 @@ Namespace Configuration.Bacnet.ViewModel
             Get
                 ' Light230V outputs are on/off, so they map to BINARY_OUTPUT. Every other output
                 ' type maps to ANALOG_OUTPUT.
-                Return If(OutputType.Value = LightAndSunblindOutputType.Light230V, ObjectType.BINARY_OUTPUT, ObjectType.ANALOG_OUTPUT)
+                Return If(OutputType.Value = LightAndSunblindOutputType.Light230V, ObjectType.BinaryOutput, ObjectType.AnalogOutput)
             End Get
         End Property
 

@@ -91,7 +91,7 @@ Namespace Configuration.Bacnet.ViewModel
 
         Public Overrides ReadOnly Property ObjectType As ObjectType
             Get
-                Return ObjectType.PidLoop
+                Return ObjectType.[Loop]
             End Get
         End Property
 

@@ -310,7 +310,7 @@ Namespace Configuration.Bacnet.ViewModel
 
       ' Only extensions that this device platform supports are offered, so the list can differ
       ' from one device to another.
-      For Each info In GenericExtensionManager.GetSupportedGenericExtensions(ModelResource.DevicePlatform, BacnetDeviceTemplateManager.Instance.GetSupportedExtensionDeviceNames(ModelResource.DevicePlatform))
+      For Each info As GenericExtensionInfo In GenericExtensionManager.GetSupportedGenericExtensions(ModelResource.DevicePlatform, BacnetDeviceTemplateManager.Instance.GetSupportedExtensionDeviceNames(ModelResource.DevicePlatform))
         ids.Add(New PropertyEnumMember(info.ExtensionId, info.Name))
       Next
 

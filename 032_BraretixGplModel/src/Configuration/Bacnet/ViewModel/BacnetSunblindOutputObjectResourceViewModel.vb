@@ -79,7 +79,7 @@ Namespace Configuration.Bacnet.ViewModel
             Get
                 ' Sunblind outputs are always analog, whatever kind of object resource is behind
                 ' them.
-                Return ObjectType.ANALOG_OUTPUT
+                Return ObjectType.AnalogOutput
             End Get
         End Property
 

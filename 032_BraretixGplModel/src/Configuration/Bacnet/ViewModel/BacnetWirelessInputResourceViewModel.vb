@@ -234,7 +234,7 @@ Public MustInherit Class BacnetWirelessInputResourceViewModel
         End If
 
         Dim defaultInfo As EnOceanDeviceInputPropertyInfo = Nothing
-        For Each info In model.InputResourceInfo.DeviceProperties
+        For Each info As EnOceanDeviceInputPropertyInfo In model.InputResourceInfo.DeviceProperties
             If Not info.IsVisibleToUser Then
                 Continue For
             End If
