@@ -40,5 +40,16 @@ Public Enum AsnPrimitiveType
     ''' A value of the BACnet ABSTRACT-SYNTAX.&amp;Type (any value).
     ''' </summary>
     SAnyValue = -4
+    ''' <summary>
+    ''' Sized kinds of an external point's data type. Real32Bits and UnsignedInteger32Bits are the
+    ''' BACnet Real and Unsigned; the callers also pass UnsignedInteger8Bits as a one-byte field size
+    ''' and Real32Bits as a four-byte one, so those two keep the values 1 and 4.
+    ''' </summary>
+    UnsignedInteger8Bits = 1
+    SignedInteger8Bits = 13
+    UnsignedInteger16Bits = 14
+    SignedInteger16Bits = 15
+    UnsignedInteger32Bits = UnsignedInteger
+    Real32Bits = Real
 End Enum
 End Namespace

@@ -10,6 +10,8 @@ Namespace Services
 
         ReadOnly Property ModelId() As String
 
+        ReadOnly Property ThirdParty() As Boolean
+
         ''' <summary>
         ''' ChangeModelId is the only member here that changes data; the rest are read-only.
         ''' </summary>

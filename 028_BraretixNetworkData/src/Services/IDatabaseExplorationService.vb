@@ -11,5 +11,7 @@ Namespace Services
         ReadOnly Property Networks() As List(Of INetwork)
 
         Function GetDeviceByUniqueIdentifier(ByVal uid As String) As IDevice
+
+        Function FindFirstObject(Of T As INetworkObject)(ByVal predicate As Predicate(Of T)) As T
     End Interface
 End Namespace

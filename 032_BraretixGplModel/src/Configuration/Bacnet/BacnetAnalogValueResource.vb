@@ -664,7 +664,7 @@ Namespace Configuration.Bacnet
             [Properties].Add(New Common.ScalarWithUnitsProperty(Me, "RampTime", ScalarPropertyType.UnsignedInteger16Bits, UnitsManager.GetUnit(Braretix.Network.Data.Units.EngineeringUnits.Seconds)))
             [Properties].Add(New Common.ScalarWithUnitsProperty(Me, "SaturationTime", ScalarPropertyType.UnsignedInteger16Bits, UnitsManager.GetUnit(Braretix.Network.Data.Units.EngineeringUnits.Seconds)))
             [Properties].Add(New BitFieldProperty(Me, "Options", 3))
-            [Properties].Add(New Braretix.Gpl.Model.Configuration.Common.StringProperty(Me, "ObjectName", 32))
+            [Properties].Add(New Braretix.Gpl.Model.Configuration.StringProperty(Me, "ObjectName", 32))
             [Properties].Add(New ScalarProperty(Me, "ObjectUnit", ScalarPropertyType.UnsignedInteger8Bits))
             [Properties].Add(New Common.ScalarWithUnitsProperty(Me, "CovPeriod", ScalarPropertyType.UnsignedInteger16Bits, UnitsManager.GetUnit(Braretix.Network.Data.Units.EngineeringUnits.Seconds)))
             [Properties].Add(New Common.ScalarWithUnitsProperty(Me, "CovMinSendTime", ScalarPropertyType.UnsignedInteger16Bits, UnitsManager.GetUnit(Braretix.Network.Data.Units.EngineeringUnits.Seconds)))
@@ -689,7 +689,7 @@ Namespace Configuration.Bacnet
             Me.RampTime.FreezeUnits = True
             Me.SaturationTime.FreezeUnits = True
             Me.ObjectType.Value = 0
-            Me.Index = Me.Index
+            Me.ChangeIndex(Me.Index)
             ' Display names are 1-based: index 0 gets the display name followed by " 1".
             ' ObjectName holds at most 32 characters.
             Me.ObjectName.Value = $"{ResourceManager.GetResourceDisplayName(Me.GetType)} {Me.Index + 1}"

@@ -42,7 +42,7 @@ Public Class BacnetDeviceConfigurationProcessingTypeChecker
             ' If the probe throws, nothing is cached and the next call probes again.
             If Not m_DeviceCache.TryGetDeviceProcessingType(device, processingType) Then
                 ' Not in cache, determine and add to cache
-                processingType = CType(If(IsDeviceRelyingOnAsynchronousConfigurationProcessing(device), DeviceConfigurationProcessingType.Aynchronous, DeviceConfigurationProcessingType.Storage), DeviceConfigurationProcessingType)
+                processingType = CType(If(IsDeviceRelyingOnAsynchronousConfigurationProcessing(device), DeviceConfigurationProcessingType.Aynchronous, DeviceConfigurationProcessingType.Synchronous), DeviceConfigurationProcessingType)
                 m_DeviceCache.AddDeviceEntry(device, processingType)
             End If
             Return processingType

@@ -267,7 +267,7 @@ Public Class BacnetExternalPointResource
         If updatePollTime Then
             Select Case AccessType.Value
 
-                Case ExternalPointAccessType.SubscribeCOV, ExternalPointAccessType.SubscribeCOVProperty
+                Case ExternalPointAccessType.ConfirmedCOVSubscription, ExternalPointAccessType.UnconfirmedCOVSubscription
                     PollTime.Value = 600    ' Every 10 minutes
 
                 Case ExternalPointAccessType.ReceiveBroadcastCOV
@@ -354,7 +354,7 @@ Public Class BacnetExternalPointResource
     ''' </summary>
     Public Function IsUsingCOV() As Boolean
         Select Case AccessType.Value
-            Case ExternalPointAccessType.SubscribeCOV, ExternalPointAccessType.SubscribeCOVProperty, ExternalPointAccessType.ReceiveBroadcastCOV,
+            Case ExternalPointAccessType.ConfirmedCOVSubscription, ExternalPointAccessType.UnconfirmedCOVSubscription, ExternalPointAccessType.ReceiveBroadcastCOV,
                      ExternalPointAccessType.SendLocalBroadcastCOV, ExternalPointAccessType.SendGlobalBroadcastCOV
                 Return True
             Case Else
@@ -448,7 +448,7 @@ Public Class BacnetExternalPointResource
         ' Byte 4 is the status. When it is not Ok, the status description is shown instead of the
         ' value.
         Dim status As ExternalPointStatus = data(4)
-        If status = ExternalPointStatus.Ok Then
+        If status = ExternalPointStatus.NoError Then
             If ResourceFormat IsNot Nothing Then
                 Return ResourceFormat.GetFormattedText(value, Project)
             Else

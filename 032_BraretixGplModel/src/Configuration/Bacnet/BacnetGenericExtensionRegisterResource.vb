@@ -137,7 +137,7 @@ Namespace Configuration.Bacnet
 
         Protected Overrides Sub InitializeProperties()
             Me.Properties.Add(New ScalarProperty(Me, "ModuleNumber", ScalarPropertyType.UnsignedInteger8Bits))
-            Me.Properties.Add(New EnumerationProperty(Of GenericExtensionRegisterType)(Me, "RegisterType", GenericExtensionRegisterType.Input))
+            Me.Properties.Add(New EnumerationProperty(Of GenericExtensionRegisterType)(Me, "RegisterType", GenericExtensionRegisterType.RegisterTypeDiscreateInput))
             Me.Properties.Add(New ScalarProperty(Me, "Address", ScalarPropertyType.UnsignedInteger16Bits))
 
             ' Widths 4, 1 and 3 pack DataType (0 to 15), ReadWrite (0 or 1) and Endianness (0 to

@@ -81,7 +81,7 @@ Namespace Configuration.Bacnet
             For Each registerInfo As GenericExtensionRegisterInfo In extensionInfo.GenericExtensionRegisterDataInfos
                 ' Registers take the next index of their type; when none is created, that
                 ' definition entry is skipped without an error.
-                Dim res As BacnetGenericExtensionRegisterResource = DirectCast(Me.ResourceManager.CreateNextResource(GetType(BacnetGenericExtensionRegisterResource)), BacnetGenericExtensionRegisterResource)
+                Dim res As BacnetGenericExtensionRegisterResource = DirectCast(Me.ResourceManager.CreateNextResource(GetType(BacnetGenericExtensionRegisterResource), Nothing), BacnetGenericExtensionRegisterResource)
 
                 If res IsNot Nothing Then
                     res.ConfigureProperties(registerInfo)
@@ -96,7 +96,7 @@ Namespace Configuration.Bacnet
 
                     ' The register is saved before the relation is added; adding the relation
                     ' makes the register read its module number from this extension again.
-                    Me.ResourceManager.AddRelation(Me, res)
+                    Me.ResourceManager.AddRelation(Me, res, ResourceRelationshipType.SingleOwnership)
                 End If
             Next
         End Sub

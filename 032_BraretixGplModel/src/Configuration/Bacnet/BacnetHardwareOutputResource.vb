@@ -809,22 +809,22 @@ Namespace Configuration.Bacnet
 					Return True
 
 				Case OutputSignalType.Analog0To10Volts
-					Return ((Me.SupportSignalTypeFeatures And HardwareOutputFeatures.VoltMode) > 0)
+					Return ((Me.SupportSignalTypeFeatures And HardwareOutputFeatures.Analog_0_10_V) > 0)
 
 				Case OutputSignalType.Analog0To20Milliamps
-					Return ((Me.SupportSignalTypeFeatures And HardwareOutputFeatures.CurrentMode) > 0)
+					Return ((Me.SupportSignalTypeFeatures And HardwareOutputFeatures.Analog_0_20_mA) > 0)
 
 				Case OutputSignalType.Digital
-					Return ((Me.SupportSignalTypeFeatures And HardwareOutputFeatures.DigitalMode) > 0)
+					Return ((Me.SupportSignalTypeFeatures And HardwareOutputFeatures.Digital) > 0)
 
 				Case OutputSignalType.PulseWidthModulation
-					Return ((Me.SupportSignalTypeFeatures And HardwareOutputFeatures.PwmMode) > 0)
+					Return ((Me.SupportSignalTypeFeatures And HardwareOutputFeatures.PulseWidthModulation) > 0)
 
 				Case OutputSignalType.Pulse
-					Return ((Me.SupportSignalTypeFeatures And HardwareOutputFeatures.PulseMode) > 0)
+					Return ((Me.SupportSignalTypeFeatures And HardwareOutputFeatures.Pulse) > 0)
 
 				Case OutputSignalType.Floating
-					Return ((Me.SupportSignalTypeFeatures And HardwareOutputFeatures.FloatingMode) > 0)
+					Return ((Me.SupportSignalTypeFeatures And HardwareOutputFeatures.Floating) > 0)
 
 				Case Else
 					Return False

@@ -315,12 +315,12 @@ Namespace Configuration.Bacnet
 
 			'check light output
 			If DevicePlatform.GetMaximumNumberOfResource(GetType(BacnetLightOutputResource)) < numLightOutputs AndAlso moduleInfo.LightOutputs.Count > 0 Then
-				Throw New Gpl.Model.InvalidConfigurationException(String.Format("Light outputs needed ({1}) are over limits and the maximum number is {0}.", DevicePlatform.GetMaximumNumberOfResource(GetType(BacnetLightOutputResource)), numLightOutputs), Nothing, ErrorSeverity.Critical)
+				Throw New Gpl.Model.Configuration.InvalidConfigurationException(String.Format("Light outputs needed ({1}) are over limits and the maximum number is {0}.", DevicePlatform.GetMaximumNumberOfResource(GetType(BacnetLightOutputResource)), numLightOutputs), Nothing, ErrorSeverity.Critical)
 			End If
 
 			'check sunblind output
 			If DevicePlatform.GetMaximumNumberOfResource(GetType(BacnetSunblindOutputResource)) < numSunblindOutputs AndAlso moduleInfo.SunblindOutputs.Count > 0 Then
-				Throw New Gpl.Model.InvalidConfigurationException(String.Format("Sunblind outputs needed ({1}) are over limits and the maximum number is {0}.", DevicePlatform.GetMaximumNumberOfResource(GetType(BacnetSunblindOutputResource)), numSunblindOutputs), Nothing, ErrorSeverity.Critical)
+				Throw New Gpl.Model.Configuration.InvalidConfigurationException(String.Format("Sunblind outputs needed ({1}) are over limits and the maximum number is {0}.", DevicePlatform.GetMaximumNumberOfResource(GetType(BacnetSunblindOutputResource)), numSunblindOutputs), Nothing, ErrorSeverity.Critical)
 			End If
 		End Sub
 
@@ -329,14 +329,14 @@ Namespace Configuration.Bacnet
 				' The address must be unique among all light and sunblind modules. Both modules
 				' sharing an address will report the error.
 				If resource IsNot Me AndAlso resource.Number.Value = Number.Value Then
-					Throw New Gpl.Model.InvalidConfigurationException("More than one light and sunblind module shares the same address.", Nothing, ErrorSeverity.Critical)
+					Throw New Gpl.Model.Configuration.InvalidConfigurationException("More than one light and sunblind module shares the same address.", Nothing, ErrorSeverity.Critical)
 				End If
 			Next
 
 			' Address 0 is rejected. Number starts at 0, so a new module fails validation until it
 			' is given an address.
 			If Number.Value = 0 Then
-				Throw New Gpl.Model.InvalidConfigurationException("Invalid module address.")
+				Throw New Gpl.Model.Configuration.InvalidConfigurationException("Invalid module address.")
 			End If
 		End Sub
 

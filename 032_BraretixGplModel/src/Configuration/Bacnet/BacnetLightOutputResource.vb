@@ -145,7 +145,7 @@ Public Class BacnetLightOutputResource
 
         MyBase.Properties.Add(New ScalarProperty(Me, "ModuleNumber", ScalarPropertyType.UnsignedInteger8Bits))
         MyBase.Properties.Add(New ScalarProperty(Me, "OutputNumber", ScalarPropertyType.UnsignedInteger8Bits))
-        MyBase.Properties.Add(New EnumerationProperty(Of LightAndSunblindOutputType)(Me, "OutputType", LightAndSunblindOutputType.DigitalOutput))
+        MyBase.Properties.Add(New EnumerationProperty(Of LightAndSunblindOutputType)(Me, "OutputType", 1))
         MyBase.Properties.Add(New ScalarProperty(Me, "DimmingManagement", ScalarPropertyType.UnsignedInteger8Bits))
         MyBase.Properties.Add(New ScalarWithUnitsProperty(Me, "FadeTime", ScalarPropertyType.UnsignedInteger32Bits))
         MyBase.Properties.Add(New ScalarWithUnitsProperty(Me, "DefaultAction", ScalarPropertyType.Real32Bits))

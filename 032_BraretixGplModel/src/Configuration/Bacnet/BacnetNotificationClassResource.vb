@@ -174,7 +174,7 @@ Namespace Configuration.Bacnet
                 If (iDest < recipientList.Count) Then
                     ' A Recipient without a name attribute makes Attributes.Item return Nothing
                     ' and this line throw.
-                    Me.Destinations.Elements.Item(iDest).DestinationName.Value = recipientList.Item(iDest).Attributes.Item("name").InnerText
+                    DirectCast(Me.Destinations.Elements.Item(iDest), BacnetDestinationProperty).DestinationName.Value = recipientList.Item(iDest).Attributes.Item("name").InnerText
                 End If
             Next
         End Sub

@@ -44,7 +44,7 @@ Namespace Configuration.Bacnet
 				' ones, is used.
 				Dim attribute As ResourceConfigurationInfoAttribute = TryCast(custAttribs(0), ResourceConfigurationInfoAttribute)
 
-				Dim templateEntry As Platforms.Common.DeviceTemplates.MemoryMapEntry = CType(platform.DeviceTemplate.GetComponent(GetType(Platforms.Common.DeviceTemplates.MemoryMapComponent)), Platforms.Common.DeviceTemplates.MemoryMapComponent).GetEntry(attribute.ComponentName)
+				Dim templateEntry As Platforms.Common.DeviceTemplates.MemoryMapEntry = CType(DirectCast(platform, ISupportsDeviceTemplate).DeviceTemplate.GetComponent(GetType(Platforms.Common.DeviceTemplates.MemoryMapComponent)), Platforms.Common.DeviceTemplates.MemoryMapComponent).GetEntry(attribute.ComponentName)
 				If templateEntry IsNot Nothing Then
 					' Debug builds skip the firmware version gate.
 					If Platforms.Platform.IsDebugVersion OrElse platform.DeviceVersion >= templateEntry.MinimumVersion Then
@@ -84,7 +84,7 @@ Namespace Configuration.Bacnet
 				Dim custAttributesWrite As Object() = Me.GetType.GetCustomAttributes(GetType(ResourceConfigurationInfoAttribute), True)
 				Dim attribute As ResourceConfigurationInfoAttribute = TryCast(custAttributesWrite(0), ResourceConfigurationInfoAttribute)
 
-				Dim memoryMap As Platforms.Common.DeviceTemplates.MemoryMapEntry = CType(platform.DeviceTemplate.GetComponent(GetType(Platforms.Common.DeviceTemplates.MemoryMapComponent)), Platforms.Common.DeviceTemplates.MemoryMapComponent).GetEntry(attribute.ComponentName)
+				Dim memoryMap As Platforms.Common.DeviceTemplates.MemoryMapEntry = CType(DirectCast(platform, ISupportsDeviceTemplate).DeviceTemplate.GetComponent(GetType(Platforms.Common.DeviceTemplates.MemoryMapComponent)), Platforms.Common.DeviceTemplates.MemoryMapComponent).GetEntry(attribute.ComponentName)
 				If memoryMap IsNot Nothing Then
 					If Platforms.Platform.IsDebugVersion OrElse platform.DeviceVersion >= memoryMap.MinimumVersion Then
 						If platform.SupportsRequirements(memoryMap.Requirements) Then
@@ -134,7 +134,7 @@ Namespace Configuration.Bacnet
 		End Function
 
 		Protected Function TryGetDeleteObjectResourceTask(platform As Platforms.Platform, resource As BacnetResource, objResource As BacnetObjectResource, offset As Int32, objectIndex As Integer, indexTodisplay As Integer, ByRef result As DeleteBacnetObjectTask) As Boolean
-			Dim memoryMap = CType(platform.DeviceTemplate.GetComponent(GetType(Platforms.Common.DeviceTemplates.MemoryMapComponent)), Platforms.Common.DeviceTemplates.MemoryMapComponent)
+			Dim memoryMap = CType(DirectCast(platform, ISupportsDeviceTemplate).DeviceTemplate.GetComponent(GetType(Platforms.Common.DeviceTemplates.MemoryMapComponent)), Platforms.Common.DeviceTemplates.MemoryMapComponent)
 			' This assumes the resource type carries the info attribute. Indexing element 0 throws
 			' when it does not.
 			Dim infoAttribute As ResourceConfigurationInfoAttribute = CType(resource.GetType.GetCustomAttributes(GetType(ResourceConfigurationInfoAttribute), True)(0), ResourceConfigurationInfoAttribute)
@@ -172,7 +172,7 @@ Namespace Configuration.Bacnet
 
 		Protected Function TryGetDeleteObjectResourceTask(platform As Platform, resource As BacnetObjectResource, ByRef result As DeleteBacnetObjectTask) As Boolean
 			If platform IsNot Nothing Then
-				Dim memoryMap As Platforms.Common.DeviceTemplates.MemoryMapComponent = CType(platform.DeviceTemplate.GetComponent(GetType(Platforms.Common.DeviceTemplates.MemoryMapComponent)), Platforms.Common.DeviceTemplates.MemoryMapComponent)
+				Dim memoryMap As Platforms.Common.DeviceTemplates.MemoryMapComponent = CType(DirectCast(platform, ISupportsDeviceTemplate).DeviceTemplate.GetComponent(GetType(Platforms.Common.DeviceTemplates.MemoryMapComponent)), Platforms.Common.DeviceTemplates.MemoryMapComponent)
 
 				'We grab the class name attribute
 				If resource.GetType.IsDefined(GetType(ResourceConfigurationInfoAttribute), True) Then

@@ -219,7 +219,7 @@ Namespace Configuration.Bacnet
       Properties.Add(New ScalarProperty(Me, "ModuleNumber", ScalarPropertyType.UnsignedInteger8Bits))
       Properties.Add(New ScalarProperty(Me, "OutputNumber", ScalarPropertyType.UnsignedInteger8Bits))
 
-      Properties.Add(New EnumerationProperty(Of LightAndSunblindOutputType)(Me, "OutputType", LightAndSunblindOutputType.Slat))
+      Properties.Add(New EnumerationProperty(Of LightAndSunblindOutputType)(Me, "OutputType", 1))
 
       Properties.Add(New ScalarWithUnitsProperty(Me, "TranslationTime", ScalarPropertyType.UnsignedInteger32Bits))
       Properties.Add(New ScalarWithUnitsProperty(Me, "TranslationMinPosition", ScalarPropertyType.Real32Bits))

@@ -889,7 +889,7 @@ Namespace Configuration.Bacnet
         ''' </summary>
         Private Sub ReadInputConfigurationFromFile()
             If Me.GetRelationsAsTarget().Count <> 0 Then
-                Dim wirelessModule = CType(Me.GetRelationsAsTarget(0).FromResource, BacnetWirelessModuleResource)
+                Dim wirelessModule = CType(Me.GetRelationsAsTarget()(0).FromResource, BacnetWirelessModuleResource)
                 Dim eepValue = CType(wirelessModule.ModuleType.Value, Integer)
                 If eepValue <> 0 Then
                     Dim deviceInfo = EnOceanDeviceProfileManager.GetDeviceInfo(eepValue)
@@ -925,7 +925,7 @@ Namespace Configuration.Bacnet
 
         Public Function GetModuleResource() As BacnetWirelessModuleResource
             If GetRelationsAsTarget.Count > 0 Then
-                Return CType(GetRelationsAsTarget(0).FromResource, BacnetWirelessModuleResource)
+                Return CType(GetRelationsAsTarget()(0).FromResource, BacnetWirelessModuleResource)
             Else
                 ' Without a module relation there is no module to return.
                 Return Nothing

@@ -8,5 +8,6 @@ Public Enum ExternalPointBindingType
     <Description("Unassigned")>     Unassigned
     <Description("Database")>   DatabaseDevice
     <Description("Manual")>             Custom
+    <Description("BACnet point value")> BACnetPointValue
 End Enum
 End Namespace

@@ -19,7 +19,7 @@ Namespace Platforms.Bacnet
                     Dim relations As List(Of Configuration.ResourceRelationship) = CType(referenceable, Configuration.Bacnet.BacnetVavActuatorPositionResource).GetAllRelations()
 
                     For Each relation As Configuration.ResourceRelationship In relations
-                        If found AndAlso result.Query.Options.Scope <> ReferenceSearchScope.All Then
+                        If found AndAlso result.Query.Options.Scope <> ReferenceAnalysisScope.AllRefs Then
                             Exit For
                         End If
 

@@ -224,7 +224,7 @@ Namespace Platforms.Bacnet
                             deviceData.AddRange(getDevicesData)
                         End If
                     Catch ex As FieldBusTransactionException When ex.ErrorClass = ErrorClass.Services And
-                            ex.ErrorCode = ErrorCode.SNV_INVALID_FUNC
+                            ex.ErrorCode = ErrorCode.ServiceRequestDenied
                     End Try
                 Next
             End If

@@ -94,7 +94,7 @@ Namespace Platforms.Bacnet
                     Dim apr As IBacnetAlarmParametersProvider = DirectCast(r, IBacnetAlarmParametersProvider)
                     ' After the first match, the remaining providers are skipped unless the query
                     ' asks for all occurrences.
-                    If bFound AndAlso result.Query.Options.Scope <> ReferenceQuerySearchScope.AllOccurences Then Continue For
+                    If bFound AndAlso result.Query.Options.Scope <> ReferenceAnalysisScope.AllRefs Then Continue For
 
                     ' Matches only providers with alarms enabled whose notification class instance
                     ' equals the resource index plus one.
@@ -159,7 +159,7 @@ Namespace Platforms.Bacnet
 
                 For Each variable As LiveBacnetVariable In variables
 
-                    If bFound AndAlso result.Query.Options.Scope <> ReferenceQuerySearchScope.AllOccurences Then Continue For
+                    If bFound AndAlso result.Query.Options.Scope <> ReferenceAnalysisScope.AllRefs Then Continue For
                     ' Only variables that target the local device can refer to these objects.
                     If Not variable.Target.Value.UseLocalDevice.Value Then Continue For
 
@@ -170,7 +170,7 @@ Namespace Platforms.Bacnet
                     For Each objectResource As BacnetObjectResource In objectResources
                         ' Also skips the remaining objects after a match, unless all occurrences
                         ' are requested.
-                        If bFound AndAlso result.Query.Options.Scope <> ReferenceQuerySearchScope.AllOccurences Then Continue For
+                        If bFound AndAlso result.Query.Options.Scope <> ReferenceAnalysisScope.AllRefs Then Continue For
 
 
                         If objectResource.GetObjectIdentifier() = temp Then

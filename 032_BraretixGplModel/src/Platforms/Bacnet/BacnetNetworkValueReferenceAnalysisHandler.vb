@@ -16,7 +16,7 @@ Namespace Platforms.Bacnet
                 Dim networkValues As List(Of Configuration.Bacnet.BacnetExternalPointResource) = analyzer.Project.ResourceManager.GetResources(Of Configuration.Bacnet.BacnetExternalPointResource)(True)
 
                 For Each networkValue As Configuration.Bacnet.BacnetExternalPointResource In networkValues
-                    If found AndAlso result.Query.Options.Scope <> ReferenceSearchScope.All Then
+                    If found AndAlso result.Query.Options.Scope <> ReferenceAnalysisScope.AllRefs Then
                         Exit For
                     End If
 
@@ -28,7 +28,7 @@ Namespace Platforms.Bacnet
                         For Each ownedResource As Configuration.Bacnet.BacnetObjectResource In ownedResources
                             ' Unless the scope is All, the search stops at the first match, here
                             ' and in the outer loop.
-                            If found AndAlso result.Query.Options.Scope <> ReferenceSearchScope.All Then
+                            If found AndAlso result.Query.Options.Scope <> ReferenceAnalysisScope.AllRefs Then
                                 Exit For
                             End If
 

@@ -66,7 +66,7 @@ Namespace Platforms.Bacnet
         ''' The default value is DateTime.MinValue, so the first read of DeviceIsOnline always
         ''' starts a refresh.
         ''' </summary>
-        Private m_DateOfLastStateRefresh As DateTime
+        Private m_DateOfLastStateRefresh As System.DateTime
         Private m_CurrentRefreshStateTask As System.Threading.Tasks.Task
 
         ''' <summary>
@@ -126,7 +126,7 @@ Namespace Platforms.Bacnet
                 ' The state check is throttled to one background refresh per
                 ' DeviceStateRefreshThrottleInterval milliseconds. The value returned below comes
                 ' from the cached state, so a refresh started here only affects later reads.
-                If DateTime.Now.Subtract(m_DateOfLastStateRefresh).TotalMilliseconds > DeviceStateRefreshThrottleInterval Then
+                If System.DateTime.Now.Subtract(m_DateOfLastStateRefresh).TotalMilliseconds > DeviceStateRefreshThrottleInterval Then
                     ' A new refresh starts only once the previous task has finished. While one is
                     ' still running after the interval, no task is queued and the timestamp is not
                     ' moved.
@@ -153,7 +153,7 @@ Namespace Platforms.Bacnet
                             End Sub)
                         ' The timestamp is set only when a task is actually started. If the
                         ' previous task is still busy, the next read tries again.
-                        m_DateOfLastStateRefresh = DateTime.Now
+                        m_DateOfLastStateRefresh = System.DateTime.Now
                     End If
                 End If
 
@@ -168,7 +168,7 @@ Namespace Platforms.Bacnet
                     Select Case bacnetService.State
                         ' Any state other than NotResponding or Unknown counts as online here.
                         ' IsDeviceCurrentlyOnline is stricter and accepts only Operational.
-                        Case DeviceStatus.NotResponding, DeviceStatus.Unknown
+                        Case DeviceStatus.NotOnline, DeviceStatus.Unknown
                             Return False
                         Case Else
                             Return True
@@ -941,7 +941,7 @@ Namespace Platforms.Bacnet
             analyzer.RegisterAnalysisHandler(New BacnetNetworkValueReferenceAnalysisHandler)
             analyzer.RegisterAnalysisHandler(New BacnetLiveVariableReferenceAnalysisHandler)
             analyzer.RegisterAnalysisHandler(New BacnetNotificationClassReferenceAnalysisHandler)
-            analyzer.RegisterAnalysisHandler(New CommonILimitedResourceReferenceAnalysisHandler(GetType(BacnetSmartVueModuleResource)))
+            analyzer.RegisterAnalysisHandler(New CommonILimitedResourceReferenceAnalysisHandler({GetType(BacnetSmartVueModuleResource)}))
             analyzer.RegisterAnalysisHandler(New CommonVariableOnViewModelReferenceAnalysisHandler())
         End Sub
 

@@ -181,7 +181,7 @@ Namespace Platforms.Bacnet
                 For Each smartVueModule As Configuration.Bacnet.BacnetSmartVueModuleResource In smartVueModules
                     ' Unless the scope is All, the search stops after the first module with
                     ' matches. All matches inside that module are still added.
-                    If found AndAlso result.Query.Options.Scope <> ReferenceSearchScope.All Then
+                    If found AndAlso result.Query.Options.Scope <> ReferenceAnalysisScope.AllRefs Then
                         Exit For
                     End If
 

@@ -1837,7 +1837,7 @@ Namespace Configuration.Bacnet.ViewModel
                 Case InputSignalType.Voltage0To10Volts
                     Return (m_Features And HardwareInputFeatures.Voltage0To10Volts) > CType(0, HardwareInputFeatures)
                 Case InputSignalType.Current0To20Milliamps
-                    Return (m_Features And HardwareInputFeatures.Current0To20mA) > CType(0, HardwareInputFeatures)
+                    Return (m_Features And HardwareInputFeatures.Current0To20Milliamps) > CType(0, HardwareInputFeatures)
                 Case Else
                     Return True
             End Select

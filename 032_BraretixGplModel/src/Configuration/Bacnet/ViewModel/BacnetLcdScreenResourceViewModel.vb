@@ -106,9 +106,9 @@ Namespace Configuration.Bacnet.ViewModel
 		''' </summary>
 		<Category("General")>
 		<DisplayName("Description")>
-		Public ReadOnly Property Description As StringProperty
+		Public ReadOnly Property Description As GenericProperty(Of String)
 			Get
-				Return CType(Properties("Description"), StringProperty)
+				Return CType(Properties("Description"), GenericProperty(Of String))
 			End Get
 		End Property
 
@@ -186,42 +186,42 @@ Namespace Configuration.Bacnet.ViewModel
 		<Category(LanguagesCategory)>
 		<DisplayName("Default Language")>
 		<CustomEnumProvider("GetDefaultLanguages", False, True)>
-		Public ReadOnly Property DefaultLanguage As StringProperty
+		Public ReadOnly Property DefaultLanguage As GenericProperty(Of String)
 			Get
-				Return CType(Properties("DefaultLanguage"), StringProperty)
+				Return CType(Properties("DefaultLanguage"), GenericProperty(Of String))
 			End Get
 		End Property
 
 		<Category(LanguagesCategory)>
 		<DisplayName("Optional")>
 		<CustomEnumProvider("GetOptionalLanguages", False, True)>
-		Public ReadOnly Property Languages As StringProperty
+		Public ReadOnly Property Languages As GenericProperty(Of String)
 			Get
-				Return CType(Properties("Languages"), StringProperty)
+				Return CType(Properties("Languages"), GenericProperty(Of String))
 			End Get
 		End Property
 
 		<Category(LanguagesCategory)>
 		<DisplayName("Use built-in English")>
-		Public ReadOnly Property English As BooleanProperty
+		Public ReadOnly Property English As GenericProperty(Of Boolean)
 			Get
-				Return CType(Properties("English"), BooleanProperty)
+				Return CType(Properties("English"), GenericProperty(Of Boolean))
 			End Get
 		End Property
 
 		<Category(LanguagesCategory)>
 		<DisplayName("Use built-in French")>
-		Public ReadOnly Property French As BooleanProperty
+		Public ReadOnly Property French As GenericProperty(Of Boolean)
 			Get
-				Return CType(Properties("French"), BooleanProperty)
+				Return CType(Properties("French"), GenericProperty(Of Boolean))
 			End Get
 		End Property
 
 		<Category(LanguagesCategory)>
 		<DisplayName("Use custom language")>
-		Public ReadOnly Property CustomLanguage As BooleanProperty
+		Public ReadOnly Property CustomLanguage As GenericProperty(Of Boolean)
 			Get
-				Return CType(Properties("CustomLanguage"), BooleanProperty)
+				Return CType(Properties("CustomLanguage"), GenericProperty(Of Boolean))
 			End Get
 		End Property
 
@@ -244,7 +244,7 @@ Namespace Configuration.Bacnet.ViewModel
 
 			' The object name is limited to 32 characters and is not linked back through any
 			' handler in this class.
-			Me.AddViewModelPropertyWithReference(Nothing, New StringProperty(CType(Me, IObjectPropertyContainer), "ObjectName", curLcdScreenResource.Name),
+			Me.AddViewModelPropertyWithReference(Nothing, New GenericProperty(Of String)(CType(Me, IObjectPropertyContainer), "ObjectName", curLcdScreenResource.Name),
 																				New CategoryAttribute("General"),
 																				New DisplayNameAttribute("Object name"),
 																				New MaxLengthAttribute(32))
@@ -259,13 +259,13 @@ Namespace Configuration.Bacnet.ViewModel
 			Me.AddViewModelPropertyWithReference(Nothing, New IntProperty(CType(Me, IObjectPropertyContainer), "AboutImagePadding", configData.AboutPageImagePadding))
 
 			Me.AddViewModelPropertyWithReference(Nothing, New GenericProperty(Of ObjectPropertyContainerCollection(Of CommonLcdScreenUserInfo))(CType(Me, IObjectPropertyContainer), "Users", New ObjectPropertyContainerCollection(Of CommonLcdScreenUserInfo)))
-			Me.AddViewModelPropertyWithReference(Nothing, New BooleanProperty(CType(Me, IObjectPropertyContainer), "English", configData.UseBuiltInEnglish))
-			Me.AddViewModelPropertyWithReference(Nothing, New BooleanProperty(CType(Me, IObjectPropertyContainer), "French", configData.UseBuiltInFrench))
-			Me.AddViewModelPropertyWithReference(Nothing, New BooleanProperty(CType(Me, IObjectPropertyContainer), "CustomLanguage", configData.UseOptionalLanguage))
-			Me.AddViewModelPropertyWithReference(Nothing, New StringProperty(CType(Me, IObjectPropertyContainer), "Languages", Me.GetLanguageDisplayName(configData.OptionalLanguageFileKey)))
+			Me.AddViewModelPropertyWithReference(Nothing, New GenericProperty(Of Boolean)(CType(Me, IObjectPropertyContainer), "English", configData.UseBuiltInEnglish))
+			Me.AddViewModelPropertyWithReference(Nothing, New GenericProperty(Of Boolean)(CType(Me, IObjectPropertyContainer), "French", configData.UseBuiltInFrench))
+			Me.AddViewModelPropertyWithReference(Nothing, New GenericProperty(Of Boolean)(CType(Me, IObjectPropertyContainer), "CustomLanguage", configData.UseOptionalLanguage))
+			Me.AddViewModelPropertyWithReference(Nothing, New GenericProperty(Of String)(CType(Me, IObjectPropertyContainer), "Languages", Me.GetLanguageDisplayName(configData.OptionalLanguageFileKey)))
 			' Starts as "English" and is overwritten by the language id below. An unknown id, or
 			' id 2 with no matching language, leaves "English".
-			Me.AddViewModelPropertyWithReference(Nothing, New StringProperty(CType(Me, IObjectPropertyContainer), "DefaultLanguage", "English"))
+			Me.AddViewModelPropertyWithReference(Nothing, New GenericProperty(Of String)(CType(Me, IObjectPropertyContainer), "DefaultLanguage", "English"))
 			Me.AddViewModelPropertyWithReference(Nothing, New GenericProperty(Of ObjectPropertyContainerCollection(Of CommonLcdScreenFavoriteGroupInfo))(CType(Me, IObjectPropertyContainer), "FavoritesGroups", New ObjectPropertyContainerCollection(Of CommonLcdScreenFavoriteGroupInfo)))
 
 			Dim commonMainLineInfo As CommonLcdScreenTextLineInfo

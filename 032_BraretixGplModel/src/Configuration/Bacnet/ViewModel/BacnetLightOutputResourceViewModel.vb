@@ -367,12 +367,12 @@ Namespace Configuration.Bacnet.ViewModel
         Function GetModuleNameToDisplay() As String
             ' Only the first relation from a light and sunblind module is used. It returns an
             ' empty string when there is none.
-            Dim relations As List(Of ModelResourceRelation) = ModelResource.GetRelationsAsTarget(GetType(BacnetLightAndSunblindModuleResource))
+            Dim relations As List(Of ResourceRelationship) = ModelResource.GetRelationsAsTarget(GetType(BacnetLightAndSunblindModuleResource))
             Return If(relations.Count > 0, relations(0).FromResource.Name, String.Empty)
         End Function
 
         Private Function GetModuleNumber() As Integer
-            Dim relations As List(Of ModelResourceRelation) = ModelResource.GetRelationsAsTarget(GetType(BacnetLightAndSunblindModuleResource))
+            Dim relations As List(Of ResourceRelationship) = ModelResource.GetRelationsAsTarget(GetType(BacnetLightAndSunblindModuleResource))
             If relations.Count > 0 Then
                 ' Index is zero-based, so the first module (index 0) gives 1. Zero means no module
                 ' relation.

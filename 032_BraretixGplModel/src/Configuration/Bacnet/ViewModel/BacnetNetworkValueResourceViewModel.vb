@@ -248,7 +248,7 @@ Namespace Configuration.Bacnet.ViewModel
             ' network or a match, the path is set to an empty string.
             Dim network As INetwork = ModelResource.DevicePlatform.Device.GetOwnerOfType(Of INetwork)
             Dim dev As IDevice = Nothing
-            If network IsNot Nothing Then dev = network.FindFirstObject(Function(d)
+            If network IsNot Nothing Then dev = network.FindFirstObject(Of IDevice)(Function(d)
                                                                             Dim bacnetService As IBacnetService = d.GetService(Of IBacnetService)()
                                                                             Return bacnetService IsNot Nothing AndAlso bacnetService.DeviceInstance = modelProp.Value
                                                                         End Function)
@@ -411,7 +411,7 @@ Namespace Configuration.Bacnet.ViewModel
             If objType IsNot Nothing Then
                 ' A throwaway instance of the standard object class is created with no application
                 ' layer, only to list the properties that class defines.
-                Dim obj As StandardBacnetObject = Activator.CreateInstance(objType, DirectCast(Nothing, BacnetServerApplicationLayer), objId)
+                Dim obj As StandardBacnetObject = Activator.CreateInstance(objType, DirectCast(Nothing, IDevice), objId)
                 For Each propId As PropertyIdentifier In [Enum].GetValues(GetType(PropertyIdentifier))
                     Dim prop As BacnetProperty = obj.Properties.GetPropertyFromIdentifier(propId)
                     If prop IsNot Nothing AndAlso point.IsPrimitiveTypeSupported(prop.PrimitiveType) Then members.Add(New PropertyEnumMember(propId, propId.ToString))
@@ -454,7 +454,7 @@ Namespace Configuration.Bacnet.ViewModel
             Dim network As INetwork = CType(Me.ModelResource.DevicePlatform, BacnetPlatform).Device.GetOwnerOfType(Of INetwork)()
 
             If network IsNot Nothing Then
-                device = network.FindFirstObject(Function(dev)
+                device = network.FindFirstObject(Of IDevice)(Function(dev)
                                                      Dim bacnetService As IBacnetService = dev.GetService(Of IBacnetService)()
                                                      Return bacnetService IsNot Nothing AndAlso bacnetService.DeviceInstance = index
                                                  End Function)
@@ -557,7 +557,7 @@ Namespace Configuration.Bacnet.ViewModel
             members.Add(New PropertyEnumMember(ExternalPointAccessType.SendLocalBroadcastCOV, dictOfServices(ExternalPointAccessType.SendLocalBroadcastCOV)))
 
             members.Add(New PropertyEnumMember(ExternalPointAccessType.WriteProperty, dictOfServices(ExternalPointAccessType.WriteProperty)))
-            members.Add(New PropertyEnumMember(ExternalPointAccessType.WritePropertyMultiple, dictOfServices(ExternalPointAccessType.WritePropertyMultiple)))
+            members.Add(New PropertyEnumMember(ExternalPointAccessType.WriteMultiple, dictOfServices(ExternalPointAccessType.WriteMultiple)))
 
             ' ReadPropertyMultiple and UnconfirmedCOVSubscription are offered only for the
             ' DatabaseDevice binding.

@@ -126,7 +126,7 @@ Namespace Configuration.Bacnet.ViewModel
 
     Protected Overridable Sub OnModelResourceResourcePropertyChanged(sender As Object, e As ResourcePropertyChangedEventArgs)
       'Synchronized the ObjectName resource property to Name viewmodel property
-      If Not m_Manual AndAlso e.Property.Name = NameOf(BacnetResource.ObjectName) AndAlso e.ValueChanged AndAlso Me.ModelResource.ResourceRenumberStatus <> ResourceRenumberStatus.IntermediateStep Then
+      If Not m_Manual AndAlso e.Property.Name = NameOf(BacnetObjectResource.ObjectName) AndAlso e.ValueChanged AndAlso Me.ModelResource.ResourceRenumberStatus <> ResourceRenumberStatus.IntermediateStep Then
         ' Set before writing Name, because that write raises events that would otherwise call back
         ' into the other handlers. The Finally clears it even if the write throws.
         m_Manual = True
@@ -148,10 +148,10 @@ Namespace Configuration.Bacnet.ViewModel
 
         ' Only subclasses that register an ObjectName property receive the new name; for the
         ' others this handler does nothing.
-        If properties.Contains(NameOf(BacnetResource.ObjectName)) Then
+        If properties.Contains(NameOf(BacnetObjectResource.ObjectName)) Then
           m_Manual = True
           Try
-            properties(NameOf(BacnetResource.ObjectName)).Value = DirectCast(ModelObject, AdvancedConfigurableResource).Name
+            properties(NameOf(BacnetObjectResource.ObjectName)).Value = DirectCast(ModelObject, AdvancedConfigurableResource).Name
           Finally
             m_Manual = False
           End Try
@@ -164,7 +164,7 @@ Namespace Configuration.Bacnet.ViewModel
     Protected Overrides Sub OnPropertyChanged(e As PropertyValueChangedEventArgs)
       ' The check on RootEvent.ValueChanged skips events where the value did not really change.
       ' The base handler still runs for every property.
-      If e.Property.Name = NameOf(BacnetResource.ObjectName) AndAlso e.RootEvent.ValueChanged Then
+      If e.Property.Name = NameOf(BacnetObjectResource.ObjectName) AndAlso e.RootEvent.ValueChanged Then
         If ModelResource IsNot Nothing AndAlso Not m_Manual Then
           Try
             m_Manual = True
