@@ -7,7 +7,5 @@ Public Enum BindingUpdateDirection
     SourceFromTarget = 1
     TargetFromSource = 2
     BindingSourceToTarget = TargetFromSource
-    ''' <summary> Both ways (guessed value: both direction bits). </summary>
-    ReadWrite = SourceFromTarget Or TargetFromSource
 End Enum
 End Namespace

@@ -231,6 +231,34 @@ Namespace Configuration.Common
             Return result
         End Function
 
+        ''' <summary>
+        ''' Writes the resource's record (layout guessed, no file settles it): index (2 bytes), source,
+        ''' SI and US unit ids (2 bytes each, &amp;HFFFF for none), default measurement system (1 byte),
+        ''' conversion multiplier and offset (4-byte reals), enumeration page id (1 byte, 0 for none),
+        ''' custom data (1 byte).
+        ''' </summary>
+        Public Sub WriteToStream(platform As Platforms.Platform, stream As System.IO.Stream)
+            Dim defaultSystem As MeasurementSystem = GetDefaultMeasurementSystem()
+            Dim sourceUnit As Units.Unit = GetSourceUnit()
+            Dim destinationSI As Units.Unit = GetDestinationSIUnit()
+            Dim destinationUS As Units.Unit = GetDestinationUSUnit()
+            DoCustomUnitsFixUp(defaultSystem, sourceUnit, destinationSI, destinationUS)
+
+            Dim page As EnumStringPage = GetEnumerationPage()
+            Dim multiplier As Single = If(AllowConversionFactors, GetConversionMultiplier(), 1)
+            Dim offset As Single = If(AllowConversionFactors, GetConversionOffset(), 0)
+
+            stream.Write([Shared].Tools.BinaryConverter.GetBytes(CULng(Resource.Index), 2, platform.DefaultEndianness), 0, 2)
+            For Each u As Units.Unit In New Units.Unit() {sourceUnit, destinationSI, destinationUS}
+                stream.Write([Shared].Tools.BinaryConverter.GetBytes(If(u Is Nothing, &HFFFFUL, CULng(u.Id)), 2, platform.DefaultEndianness), 0, 2)
+            Next
+            stream.WriteByte(CByte(defaultSystem))
+            stream.Write([Shared].Tools.BinaryConverter.GetBytes(multiplier, platform.DefaultEndianness), 0, 4)
+            stream.Write([Shared].Tools.BinaryConverter.GetBytes(offset, platform.DefaultEndianness), 0, 4)
+            stream.WriteByte(If(page Is Nothing, CByte(0), CByte(page.PageId)))
+            stream.WriteByte(If(CustomResourceData.HasValue, CustomResourceData.Value, CByte(0)))
+        End Sub
+
     End Class
 
 

@@ -82,6 +82,19 @@ Namespace Configuration.Common
             }
         End Function
 
+        ''' <summary>
+        ''' Options section (layout guessed, no file settles it): default language (1 byte), about
+        ''' page display style (1 byte), password flags (1 byte: bit 0 passwords, 1 manager, 2
+        ''' operator, 3 guest).
+        ''' </summary>
+        Protected Overridable Sub CompileOptions(manager As LcdScreenConfigurationManager, compiledDataStream As Stream)
+            Dim config As LcdScreenCustomizableConfigHolder = GetCustomizableConfigHolder()
+
+            compiledDataStream.WriteByte(CByte(config.DefaultLanguageId))
+            compiledDataStream.WriteByte(CByte(config.AboutPageDisplayStyle))
+            compiledDataStream.WriteByte(CByte(If(config.UsePasswords, 1, 0) Or If(config.UseManagerPassword, 2, 0) Or If(config.UseOperatorPassword, 4, 0) Or If(config.UseGuestPassword, 8, 0)))
+        End Sub
+
         Protected Overridable Sub CompileFavoriteGroupsDefinition(manager As LcdScreenConfigurationManager, compiledDataStream As Stream)
             ' Favorite args and groups are stored in separate streams for easy sizes calculations
             Dim groupsStream As New MemoryStream()
