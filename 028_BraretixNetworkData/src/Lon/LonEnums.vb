@@ -82,10 +82,9 @@ Namespace Lon
     Public Enum ExplicitMessageCode
         SetDeviceMode = &H6C
         NetworkVariableFetchRequest = &H73
-        ' The debug message code of the NeuronChip debugger and tasks (DebugMessageCode = 44).
+        ' The debug message code of the NeuronChip debugger and tasks (DebugMessageCode = 44,
+        ' ShortStackExplicitMessageCode.StartDebugging).
         DebugService = 44
-        ' Guessed value: the application message code of the ShortStack private transfer messages.
-        SendClientMessage = 45
     End Enum
 
     Public Enum ExplicitMessageServiceType

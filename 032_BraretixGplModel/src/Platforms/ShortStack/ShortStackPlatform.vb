@@ -590,7 +590,7 @@ Namespace Platforms.ShortStack
 			Dim messageData(data.Length) As Byte 'The first byte is the Private Transfer Message ID
 			messageData(0) = CByte(messageId)
 			Array.Copy(data, 0, messageData, 1, data.Length)
-			Dim reply As Byte() = lonService.SendMessage(New ExplicitMessage(direction, ExplicitMessageCode.SendClientMessage, messageData), 1, 1000).Data
+			Dim reply As Byte() = lonService.SendMessage(New ExplicitMessage(direction, CType(ShortStackExplicitMessageCode.PrivateTransferServiceCommand, ExplicitMessageCode), messageData), 1, 1000).Data
 			If (reply IsNot Nothing) AndAlso
 				 (reply.Length > 0) Then
 				If (reply(0) = messageId) AndAlso
