@@ -34,6 +34,15 @@ Namespace Units
             End Get
         End Property
 
+        ''' <summary>
+        ''' Tells whether the SI and US base units of this group differ.
+        ''' </summary>
+        Public ReadOnly Property HasDifferentBaseUnits As Boolean
+            Get
+                Return m_BaseSiUnit IsNot m_BaseUsUnit
+            End Get
+        End Property
+
         Public Sub New()
 
         End Sub
