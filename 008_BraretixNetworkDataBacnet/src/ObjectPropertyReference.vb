@@ -121,4 +121,21 @@ Public Class ObjectPropertyReference
         End If
     End Sub
 
+    ''' <summary>
+    ''' Compares by value: same object, property and array index. Two Nothing references are equal.
+    ''' </summary>
+    Public Shared Operator =(ByVal reference1 As ObjectPropertyReference, ByVal reference2 As ObjectPropertyReference) As Boolean
+        If reference1 Is Nothing OrElse reference2 Is Nothing Then
+            Return reference1 Is reference2
+        End If
+
+        Return reference1.ObjectIdentifier = reference2.ObjectIdentifier AndAlso
+               reference1.PropertyIdentifier = reference2.PropertyIdentifier AndAlso
+               reference1.PropertyArrayIndex = reference2.PropertyArrayIndex
+    End Operator
+
+    Public Shared Operator <>(ByVal reference1 As ObjectPropertyReference, ByVal reference2 As ObjectPropertyReference) As Boolean
+        Return Not reference1 = reference2
+    End Operator
+
 End Class
