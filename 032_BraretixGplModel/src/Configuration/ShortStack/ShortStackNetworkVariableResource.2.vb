@@ -138,8 +138,8 @@ Namespace Configuration.ShortStack
       Me.ConfigurationPropertyBindings.Add(New ConfigurationPropertyBindingInfo(CovPeriod, $"LonMarkObjects:ProgrammaticName=""{LmoName}""/NetworkVariables:ProgrammaticName={VariableName}/ConfigurationProperties:ProgrammaticName=SCPTmaxRcvTime"))
       Me.ConfigurationPropertyBindings.Add(New ConfigurationPropertyBindingInfo(DefaultOutput, $"LonMarkObjects:ProgrammaticName=""{LmoName}""/NetworkVariables:ProgrammaticName={VariableName}/ConfigurationProperties:ProgrammaticName=SCPTdefOutput"))
       Me.ConfigurationPropertyBindings.Add(New ConfigurationPropertyBindingInfo(Usage, $"LonMarkObjects:ProgrammaticName=""{LmoName}""/NetworkVariables:ProgrammaticName={VariableName}/ConfigurationProperties:ProgrammaticName=SCPTnvUsage"))
-      CovPeriod.Format = New Network.Data.Lon.TypeFormatInfo(Network.Data.Lon.Standard.Drf.ConfigurationPropertyId.SCPTmaxRcvTime)
-      Usage.Format = New Network.Data.Lon.TypeFormatInfo(Network.Data.Lon.Standard.Drf.ConfigurationPropertyId.SCPTnvUsage)
+      CovPeriod.Format = New Network.Data.Lon.TypeFormatInfo("SCPTmaxRcvTime")
+      Usage.Format = New Network.Data.Lon.TypeFormatInfo("SCPTnvUsage")
       ' DefaultOutput holds a value of the variable's own type, so it takes a clone of the
       ' variable format. OnNetworkVariableFormatChanged re-clones it when the type changes.
       DefaultOutput.Format = Format.Clone()
@@ -184,10 +184,10 @@ Namespace Configuration.ShortStack
       ' afterwards, so it sees the updated Usage.
       If resourceProperty Is Usage Then
         Select Case Mode.Value
-          Case ShortStackNetworkVariableInputMode.Bound
+          Case ShortStackNetworkVariableInputMode.StandardNvi
             CType(Usage.ValueNode.Nodes(0), TreeNodeBase).Value = IIf(ResourceUsers.Count > 0, &H1, &H0)
             CType(Usage.ValueNode.Nodes(1), TreeNodeBase).Value = &H0
-          Case ShortStackNetworkVariableInputMode.ClockSampling, ShortStackNetworkVariableInputMode.PollSampling
+          Case ShortStackNetworkVariableInputMode.StandardNci, ShortStackNetworkVariableInputMode.ApplicationSpecificNci
             CType(Usage.ValueNode.Nodes(0), TreeNodeBase).Value = IIf(ResourceUsers.Count > 0, &H1, &H0)
             CType(Usage.ValueNode.Nodes(1), TreeNodeBase).Value = &H1
           Case Else
@@ -208,7 +208,7 @@ Namespace Configuration.ShortStack
       ' by the base class.
       If ReferenceEquals(binding.ResourceProperty, DefaultOutput) Then
         Select Case Mode.Value
-          Case ShortStackNetworkVariableInputMode.Bound
+          Case ShortStackNetworkVariableInputMode.StandardNvi
             Return True
           Case Else
             Return False
@@ -228,7 +228,7 @@ Namespace Configuration.ShortStack
       MyBase.OnResourcePropertyChanged(e)
       If ReferenceEquals(e.Property, Mode) Then
         Select Case Mode.Value
-          Case ShortStackNetworkVariableInputMode.ClockSampling, ShortStackNetworkVariableInputMode.PollSampling
+          Case ShortStackNetworkVariableInputMode.StandardNci, ShortStackNetworkVariableInputMode.ApplicationSpecificNci
             CovPeriod.Value = 0
           Case Else
         End Select
@@ -360,8 +360,8 @@ Namespace Configuration.ShortStack
       ' Unlike LmoName, this needs DevicePlatform and its Device to be set. The service is used
       ' only for its ProgramId.
       Dim lonService = Me.DevicePlatform.Device.GetService(Of Network.Data.Lon.ILonService)()
-      CovMinSendTime.Format = New Network.Data.Lon.TypeFormatInfo(Network.Data.Lon.Standard.Drf.ConfigurationPropertyId.SCPTminSendTime, lonService.ProgramId)
-      CovPeriod.Format = New Network.Data.Lon.TypeFormatInfo(Network.Data.Lon.Standard.Drf.ConfigurationPropertyId.SCPTmaxSendTime, lonService.ProgramId)
+      CovMinSendTime.Format = New Network.Data.Lon.TypeFormatInfo("SCPTminSendTime", lonService.ProgramId)
+      CovPeriod.Format = New Network.Data.Lon.TypeFormatInfo("SCPTmaxSendTime", lonService.ProgramId)
       ' The increment format depends on Format, so Format must already be set at this point.
       AssignCovIncrementFormat()
 

@@ -273,12 +273,12 @@ Namespace Configuration.ShortStack
 
         Public Function GetNetworkVariableOutput() As INetworkVariable
             If DevicePlatform Is Nothing Then Return Nothing
-            Return DevicePlatform.Device.GetService(Of ILonService)().LonMarkObjects.Item(LmoName).GetObjectFromQuery("NetworkVariables:ProgrammaticName=" & OutputVariableName)
+            Return DevicePlatform.Device.GetService(Of ILonService)().LonMarkObjects.Item(LmoName).GetObjectFromQuery("NetworkVariables:ProgrammaticName=" & OutputVariableName, False)
         End Function
 
         Private Function GetNetworkVariableInput() As INetworkVariable
             If DevicePlatform Is Nothing Then Return Nothing
-            Return DevicePlatform.Device.GetService(Of ILonService)().LonMarkObjects.Item(LmoName).GetObjectFromQuery("NetworkVariables:ProgrammaticName=" & InputVariableName)
+            Return DevicePlatform.Device.GetService(Of ILonService)().LonMarkObjects.Item(LmoName).GetObjectFromQuery("NetworkVariables:ProgrammaticName=" & InputVariableName, False)
         End Function
 
         Public Overridable Sub SetType() Implements INetworkVariableChangeableType.SetType
@@ -286,7 +286,7 @@ Namespace Configuration.ShortStack
             Dim variables = Me.GetNetworkVariables()
             ' Nothing changes unless the server supports changing NV types or the device is
             ' online. In that case no definition update is sent either.
-            If DevicePlatform.Device.GetService(Of ILonService)().IsFeatureSupported(ServerFeature.ChangeNVType) OrElse DevicePlatform.DeviceIsOnline Then
+            If DevicePlatform.Device.GetService(Of ILonService)().IsFeatureSupported(ServerFeature.NetworkVariableChangeTypeOffline) OrElse DevicePlatform.DeviceIsOnline Then
                 For Each var In variables
                     ' Bound variables keep their current type.
                     If Not var.IsBound Then

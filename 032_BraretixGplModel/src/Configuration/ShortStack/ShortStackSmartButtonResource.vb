@@ -89,9 +89,9 @@ Public Class ShortStackSmartButtonResource
   End Sub
 
   Protected Overrides Sub InitializeProperties()
-    Properties.Add(New ScalarWithUnitsProperty(Me, "Offset", ScalarPropertyType.Real32Bits, EngineeringUnits.DeltaF))
-    Properties.Add(New ScalarWithUnitsProperty(Me, "SetpointMinValue", ScalarPropertyType.Real32Bits, EngineeringUnits.DeltaF))
-    Properties.Add(New ScalarWithUnitsProperty(Me, "SetpointMaxValue", ScalarPropertyType.Real32Bits, EngineeringUnits.DeltaF))
+    Properties.Add(New ScalarWithUnitsProperty(Me, "Offset", ScalarPropertyType.Real32Bits, EngineeringUnits.DeltaDegreesFahrenheit))
+    Properties.Add(New ScalarWithUnitsProperty(Me, "SetpointMinValue", ScalarPropertyType.Real32Bits, EngineeringUnits.DeltaDegreesFahrenheit))
+    Properties.Add(New ScalarWithUnitsProperty(Me, "SetpointMaxValue", ScalarPropertyType.Real32Bits, EngineeringUnits.DeltaDegreesFahrenheit))
     Properties.Add(New BitFieldProperty(Me, "Options", 8))
     Properties.Add(New ScalarWithUnitsProperty(Me, "Timeout", ScalarPropertyType.UnsignedInteger32Bits, EngineeringUnits.Hours))
     Properties.Add(New ScalarProperty(Me, "ObjectType", ScalarPropertyType.UnsignedInteger8Bits))
@@ -135,7 +135,7 @@ Public Class ShortStackSmartButtonResource
     ' then changed to the user type for its group, so that its field nodes line up with the
     ' per-button values.
     Dim var = CType(CType(lonService.LonMarkObjects("Program"), Network.Data.Lon.ILonObject).GetObjectFromQuery("NetworkVariables:ProgrammaticName=" & CommonOutputVariableName, False), Network.Data.Lon.INetworkVariable)
-    CType(var, Network.Data.Lon.ILonDataObject).ChangeFormat(New Network.Data.Lon.TypeFormatInfo(GetCommonResource.GetCommonVariableFormat(), -1, lonService.ProgramId))
+    CType(var, Network.Data.Lon.ILonDataObject).ChangeFormat(New Network.Data.Lon.TypeFormatInfo(GetCommonResource.GetCommonVariableFormat(), Network.Data.Lon.Drf.FileScope.First, lonService.ProgramId))
     Return var
   End Function
 
@@ -184,7 +184,7 @@ Public Class ShortStackSmartButtonResource
     Get
       Dim modifiableType As ModifiableValueType
       ' Only PresentValue is numeric; every other value type is treated as Boolean.
-      If NetworkValueType = SmartButtonNetworkValueType.PresentValue Then
+      If NetworkValueType = SmartButtonNetworkValueType.Temperature Then
         modifiableType = ModifiableValueType.Numeric
       Else
         modifiableType = ModifiableValueType.Boolean
