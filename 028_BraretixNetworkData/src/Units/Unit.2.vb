@@ -34,6 +34,15 @@ Namespace Units
             End Get
         End Property
 
+        ''' <summary>
+        ''' True when the group's SI and US base units are not the same unit.
+        ''' </summary>
+        Public ReadOnly Property HasDifferentBaseUnits As Boolean
+            Get
+                Return m_BaseSiUnit IsNot m_BaseUsUnit
+            End Get
+        End Property
+
         Public Sub New()
 
         End Sub
