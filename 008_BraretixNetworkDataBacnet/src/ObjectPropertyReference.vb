@@ -122,16 +122,12 @@ Public Class ObjectPropertyReference
     End Sub
 
     ''' <summary>
-    ''' Compares by value: same object, property and array index. Two Nothing references are equal.
+    ''' Two references are equal when they name the same object, property and array index.
     ''' </summary>
     Public Shared Operator =(ByVal reference1 As ObjectPropertyReference, ByVal reference2 As ObjectPropertyReference) As Boolean
-        If reference1 Is Nothing OrElse reference2 Is Nothing Then
-            Return reference1 Is reference2
-        End If
-
-        Return reference1.ObjectIdentifier = reference2.ObjectIdentifier AndAlso
-               reference1.PropertyIdentifier = reference2.PropertyIdentifier AndAlso
-               reference1.PropertyArrayIndex = reference2.PropertyArrayIndex
+        If reference1 Is Nothing OrElse reference2 Is Nothing Then Return reference1 Is reference2
+        Return reference1.ObjectIdentifier = reference2.ObjectIdentifier AndAlso reference1.PropertyIdentifier = reference2.PropertyIdentifier AndAlso
+            reference1.PropertyArrayIndex = reference2.PropertyArrayIndex
     End Operator
 
     Public Shared Operator <>(ByVal reference1 As ObjectPropertyReference, ByVal reference2 As ObjectPropertyReference) As Boolean

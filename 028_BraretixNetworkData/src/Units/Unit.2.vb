@@ -35,7 +35,7 @@ Namespace Units
         End Property
 
         ''' <summary>
-        ''' True when the group's SI and US base units are not the same unit.
+        ''' Tells whether the SI and US base units of this group differ.
         ''' </summary>
         Public ReadOnly Property HasDifferentBaseUnits As Boolean
             Get
