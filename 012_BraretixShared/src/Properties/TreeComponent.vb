@@ -6,6 +6,7 @@ Namespace Properties
 ''' Holds the top-level nodes of a tree and raises NodeAdded, NodeRemoved and NodePropertyChanged
 ''' when its nodes notify it.
 ''' </summary>
+<Serializable()>
 Public Class TreeComponent(Of T As {ITreeNode(Of T), IObjectPropertyContainer})
     Inherits Component
     Implements ITree(Of T)
@@ -97,6 +98,7 @@ End Class
 ''' A tree node with its own child collection. Its tree and parent are set only through
 ''' ITreeNode.SetTree and SetParentNode.
 ''' </summary>
+<Serializable()>
 Public MustInherit Class TreeNodeComponent(Of T As {ITreeNode(Of T), IObjectPropertyContainer})
     Inherits Component
     Implements ITreeNode(Of T)

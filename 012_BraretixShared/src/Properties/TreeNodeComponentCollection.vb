@@ -3,6 +3,7 @@ Imports Braretix.Shared.Properties
 
 Namespace Properties
 
+<Serializable()>
 Public Class TreeNodeComponentCollection(Of T As {Collections.ITreeNode(Of T), IObjectPropertyContainer})
     Inherits ObjectPropertyContainerCollection(Of T)
     Implements Collections.ITreeNodeCollection(Of T)
