@@ -66,7 +66,7 @@ Namespace Serialization.Xml
                 ' Class writers are shared by every field that references the same instance. Name
                 ' is reset from this field's key so the node gets this field's name, not one left
                 ' by another reference.
-                kvp.Value.Name = kvp.Key
+                kvp.Value.Name = XmlConvert.EncodeLocalName(kvp.Key)
                 kvp.Value.Write(writer, currentNode, Nothing)
             Next
         End Sub
