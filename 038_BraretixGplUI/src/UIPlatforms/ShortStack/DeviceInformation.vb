@@ -6,14 +6,14 @@ Imports Braretix.Shared.Runtime
 
 Namespace UIPlatforms.ShortStack
 Public Class DeviceInformation
-    Private m_Platform As Platforms.ShortStack.ShortStackPlatform
+    Private m_Platform As Model.Platforms.ShortStack.ShortStackPlatform
     Private m_DeviceExtensionsLoaded As Boolean
 
-    Public Property Platform() As Platforms.ShortStack.ShortStackPlatform
+    Public Property Platform() As Model.Platforms.ShortStack.ShortStackPlatform
         Get
             Return Me.m_Platform
         End Get
-        Set(ByVal value As Platforms.ShortStack.ShortStackPlatform)
+        Set(ByVal value As Model.Platforms.ShortStack.ShortStackPlatform)
             Me.m_Platform = value
         End Set
     End Property

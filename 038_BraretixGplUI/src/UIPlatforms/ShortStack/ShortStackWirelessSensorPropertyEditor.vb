@@ -22,7 +22,7 @@ Public Class ShortStackWirelessSensorPropertyEditor
     ''' starting point.
     ''' </summary>
     Private m_EditingControlDropDownWidth As Integer = -1
-    Private m_SelectedSensor As Configuration.Common.EnOceanDeviceInfo
+    Private m_SelectedSensor As Model.Configuration.Common.EnOceanDeviceInfo
     Private m_SensorSelectionControlHeight As Integer = 300
     Private m_RestrictedGroups As String = String.Empty
     Private m_Platform As Platforms.Platform
@@ -54,11 +54,11 @@ Public Class ShortStackWirelessSensorPropertyEditor
     End Property
 
     <Browsable(False), DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)>
-    Public Property SelectedSensor As Configuration.Common.EnOceanDeviceInfo
+    Public Property SelectedSensor As Model.Configuration.Common.EnOceanDeviceInfo
         Get
             Return m_SelectedSensor
         End Get
-        Set(value As Configuration.Common.EnOceanDeviceInfo)
+        Set(value As Model.Configuration.Common.EnOceanDeviceInfo)
             m_SelectedSensor = value
             ' This updates the combo's NullText, so the combo editor must already be built when
             ' this is set.
@@ -162,7 +162,7 @@ Public Class ShortStackWirelessSensorPropertyEditor
 
             ' Group nodes carry EnOceanDeviceGroupInfo and are skipped, so clicking a folder keeps
             ' the drop-down open. Only sensor nodes select and write a value.
-            If lNode IsNot Nothing AndAlso TypeOf lNode.Tag Is Configuration.Common.EnOceanDeviceInfo Then
+            If lNode IsNot Nothing AndAlso TypeOf lNode.Tag Is Model.Configuration.Common.EnOceanDeviceInfo Then
                 m_UltraComboEditor.CloseEditorButtonDropDowns()
                 Me.SelectedSensor = lNode.Tag
                 WritePropertyValue()
@@ -249,17 +249,17 @@ Public Class ShortStackWirelessSensorPropertyEditor
         ' gives "a" and "b". An empty string gives an empty list, which shows all groups.
         lRestrictedGroupsLower.AddRange(m_RestrictedGroups.ToLower().Split(New Char() {";"c}, StringSplitOptions.RemoveEmptyEntries))
 
-        AddGroupsToTree(Nothing, Configuration.Common.EnOceanDeviceProfileManager.DeviceInfo.Groups, lRestrictedGroupsLower)
+        AddGroupsToTree(Nothing, Model.Configuration.Common.EnOceanDeviceProfileManager.DeviceInfo.Groups, lRestrictedGroupsLower)
         ' Sensors that sit directly under the root are added whatever RestrictedGroups contains.
-        AddSensorsToTree(Nothing, Configuration.Common.EnOceanDeviceProfileManager.DeviceInfo.Devices)
+        AddSensorsToTree(Nothing, Model.Configuration.Common.EnOceanDeviceProfileManager.DeviceInfo.Devices)
 
         m_SensorTreeView.Height = SensorSelectionControlHeight
         m_SensorTreeView.Override.Sort = Infragistics.Win.UltraWinTree.SortType.Ascending
         m_SensorTreeView.EndUpdate()
     End Sub
 
-    Private Sub AddGroupsToTree(parentTreeNode As UltraWinTree.UltraTreeNode, groups As List(Of Configuration.Common.EnOceanDeviceGroupInfo), retrictedGroups As List(Of String))
-        For Each groupInfo As Configuration.Common.EnOceanDeviceGroupInfo In groups
+    Private Sub AddGroupsToTree(parentTreeNode As UltraWinTree.UltraTreeNode, groups As List(Of Model.Configuration.Common.EnOceanDeviceGroupInfo), retrictedGroups As List(Of String))
+        For Each groupInfo As Model.Configuration.Common.EnOceanDeviceGroupInfo In groups
             ' The same list is checked at every nesting level, so a subgroup must also be listed
             ' or it is hidden along with its sensors.
             If retrictedGroups IsNot Nothing AndAlso retrictedGroups.Count > 0 AndAlso Not retrictedGroups.Contains(groupInfo.Name.ToLower()) Then
@@ -284,8 +284,8 @@ Public Class ShortStackWirelessSensorPropertyEditor
         Next
     End Sub
 
-    Private Sub AddSensorsToTree(parentTreeNode As UltraWinTree.UltraTreeNode, sensors As List(Of Configuration.Common.EnOceanDeviceInfo))
-        For Each deviceInfo As Configuration.Common.EnOceanDeviceInfo In sensors
+    Private Sub AddSensorsToTree(parentTreeNode As UltraWinTree.UltraTreeNode, sensors As List(Of Model.Configuration.Common.EnOceanDeviceInfo))
+        For Each deviceInfo As Model.Configuration.Common.EnOceanDeviceInfo In sensors
             'Only add sensor if it supports the current platform
             If Platform Is Nothing OrElse deviceInfo.IsPlatformCompatible(Platform) Then
                 ' Create a new tree node 
@@ -338,7 +338,7 @@ Public Class ShortStackWirelessSensorPropertyEditor
                     ' An unknown value gives Nothing, which shows "Select Sensor" plus an "Invalid
                     ' sensor" error. A non-empty CustomError always takes precedence over the
                     ' built-in message.
-                    Me.SelectedSensor = Configuration.Common.EnOceanDeviceProfileManager.GetDeviceInfo(BoundProperty.Value)
+                    Me.SelectedSensor = Model.Configuration.Common.EnOceanDeviceProfileManager.GetDeviceInfo(BoundProperty.Value)
 
                     If Me.SelectedSensor Is Nothing Then
                         If String.IsNullOrEmpty(Me.CustomError) Then
@@ -350,7 +350,7 @@ Public Class ShortStackWirelessSensorPropertyEditor
                     m_SensorTreeView.ResetScrollable()
 
                 Case PropertyEditorDisplayMode.Operational
-                    Dim lSensor As Configuration.Common.EnOceanDeviceInfo = Configuration.Common.EnOceanDeviceProfileManager.GetDeviceInfo(BoundProperty.Value)
+                    Dim lSensor As Model.Configuration.Common.EnOceanDeviceInfo = Configuration.Common.EnOceanDeviceProfileManager.GetDeviceInfo(BoundProperty.Value)
                     If lSensor IsNot Nothing Then
                         m_Label.Text = lSensor.Name
                     Else
@@ -395,7 +395,7 @@ Public Class ShortStackWirelessSensorPropertyEditor
         End If
     End Sub
 
-    Private Sub BringSensorInView(sensorToDisplay As Configuration.Common.EnOceanDeviceInfo)
+    Private Sub BringSensorInView(sensorToDisplay As Model.Configuration.Common.EnOceanDeviceInfo)
         ' This requires a tree node whose key is the sensor's EquipmentProfileValue.
         m_SensorTreeView.GetNodeByKey(sensorToDisplay.EquipmentProfileValue).Selected = True
         m_SensorTreeView.SelectedNodes(0).BringIntoView()

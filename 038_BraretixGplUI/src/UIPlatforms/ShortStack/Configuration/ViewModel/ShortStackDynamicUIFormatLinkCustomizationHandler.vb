@@ -21,6 +21,14 @@ Namespace UIPlatforms.ShortStack.Configuration.ViewModel
 
 #Region "Control customization"
 
+        ''' <summary>
+        ''' Only the format shown for a ShortStack resource gets the "Configure..." link.
+        ''' </summary>
+        Public Overrides Function CanCustomizePropertyEditor(ByVal prop As ObjectProperty, ByVal editor As Network.Win.PropertyEditor) As Boolean
+            Dim resource = TryCast(prop.Owner, ShortStackResourceViewModel)
+            Return resource IsNot Nothing AndAlso prop Is resource.ReportableFormat
+        End Function
+
         Public Overrides ReadOnly Property CustomizesPropertyEditors() As Boolean
             Get
                 Return True

@@ -16,6 +16,22 @@ Namespace UIPlatforms.ShortStack.Configuration.ViewModel
         Inherits DynamicUICustomizationHandler
 
         ''' <summary>
+        ''' Only group controls are customized; property editors are left as created.
+        ''' </summary>
+        Public Overrides ReadOnly Property CustomizesPropertyEditors As Boolean
+            Get
+                Return False
+            End Get
+        End Property
+
+        Public Overrides Function CanCustomizePropertyEditor(ByVal prop As ObjectProperty, ByVal editor As PropertyEditor) As Boolean
+            Return False
+        End Function
+
+        Public Overrides Sub CustomizePropertyEditor(ByVal prop As ObjectProperty, ByVal editor As PropertyEditor)
+        End Sub
+
+        ''' <summary>
         ''' The first LCD resource seen by CanCustomizeGroupControl; its change event is subscribed
         ''' once and removed in Dispose.
         ''' </summary>

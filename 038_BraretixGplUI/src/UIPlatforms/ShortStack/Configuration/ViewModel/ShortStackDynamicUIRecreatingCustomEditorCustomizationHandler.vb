@@ -26,6 +26,16 @@ Namespace UIPlatforms.ShortStack.Configuration.ViewModel
         End Sub
 
         ''' <summary>
+        ''' The editors this handler creates need no further customization.
+        ''' </summary>
+        Public Overrides Function CanCustomizePropertyEditor(ByVal prop As ObjectProperty, ByVal editor As PropertyEditor) As Boolean
+            Return False
+        End Function
+
+        Public Overrides Sub CustomizePropertyEditor(ByVal prop As ObjectProperty, ByVal editor As PropertyEditor)
+        End Sub
+
+        ''' <summary>
         ''' Takes over editor creation for exactly two properties: ModuleType of a wireless module
         ''' resource and DataPointPath of a variable reference. Every other property keeps its
         ''' default editor.
