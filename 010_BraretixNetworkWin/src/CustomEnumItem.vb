@@ -46,6 +46,10 @@ Public Class CustomEnumItem
 		End Set
 	End Property
 
+	<Description("Defines the image associated with the current enumeration item.")> _
+	<DefaultValue(CStr(Nothing))> _
+	Public Property AssociatedImage As Image
+
 	<Description("Defines the object associated with the current enumeration item.")> _
 	<DefaultValue(CStr(Nothing))> _
 	Public Property DataObject() As Object

@@ -487,6 +487,12 @@ Public MustInherit Class PropertyEditor
         End Set
     End Property
 
+    ''' <summary>
+    ''' Where the indicator of the bound property's binding source stands.
+    ''' </summary>
+    <Category("Braretix"), DefaultValue(GetType(PropertyEditorBindingSourceIndicatorPosition), "DoNotDisplay")> _
+    Public Property BindingSourceIndicatorPosition As PropertyEditorBindingSourceIndicatorPosition
+
 
     ''' <summary>
     ''' Gets the list of controls which will be added in the control result container an prepended by extra controls to repair a standard property.

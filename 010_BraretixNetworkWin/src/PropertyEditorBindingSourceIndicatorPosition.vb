@@ -21,4 +21,19 @@ Public Enum PropertyEditorBindingSourceIndicatorPosition
   ''' <remarks></remarks>
   Right
 
+  ''' <summary>
+  ''' The same as DoNotDisplay.
+  ''' </summary>
+  Hidden = DoNotDisplay
+
+  ''' <summary>
+  ''' Binding source indicator will be displayed outside the editor, in its container component.
+  ''' </summary>
+  OutsideInComponent = 3
+
+  ''' <summary>
+  ''' Binding source indicator will be displayed centered on the editor.
+  ''' </summary>
+  Center = 4
+
 End Enum
