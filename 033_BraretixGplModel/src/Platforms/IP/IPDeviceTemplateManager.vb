@@ -71,7 +71,7 @@ Namespace Platforms.IP
                 For Each deviceTemplate In Me.DeviceTemplates
                     ' Default templates and templates whose type is not Devices are kept even when
                     ' their model type is not listed.
-                    If Not SupportedModelTypes.Contains(deviceTemplate.ModelType) AndAlso Not deviceTemplate.IsDefault AndAlso deviceTemplate.Type = DeviceTemplateType.Devices Then
+                    If Not SupportedModelTypes.Contains(deviceTemplate.ModelType) AndAlso Not deviceTemplate.IsDefault AndAlso deviceTemplate.Type = DeviceTemplateType.Device Then
                         templatesToBeRemovedList.Add(deviceTemplate)
                     End If
                 Next
