@@ -152,7 +152,8 @@ namespace Braretix.Emulator.Device.Configuration
 				throw new FieldBusTransactionException($"Property '{propertyId}' was not found.", ErrorClass.Property, ErrorCode.UnknownProperty);
 			}
 
-			return property.Value;
+			// Values are read back as the property's type (a REAL held as Double reads as Single).
+			return property.Value is IConvertible && !property.ValueType.IsEnum ? Convert.ChangeType(property.Value, property.ValueType, System.Globalization.CultureInfo.InvariantCulture) : property.Value;
 		}
 
 		public void WriteProperty(PropertyIdentifier propertyId, int arrayIndex, int priority, byte[] asnValue)

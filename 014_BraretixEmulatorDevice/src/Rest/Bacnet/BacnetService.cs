@@ -95,13 +95,10 @@ namespace Braretix.Emulator.Device.Rest.Bacnet
             // handle general resource
             if (resource != null)
                 return AsnEncoder.Encode(resource.ReadProperty(propertyId, arrayIndex));
-            else
-                return
-                    AsnEncoder.Encode(
-                        Emulator.GetService<BacnetDatabase>()
+            var property = Emulator.GetService<BacnetDatabase>()
                             .GetObject(objectType, objectInstance, false)
-                            .Properties.GetPropertyFromIdentifier(propertyId)
-                            .Value);
+                            .Properties.GetPropertyFromIdentifier(propertyId);
+            return AsnEncoder.Encode(property.Value is IConvertible && !property.ValueType.IsEnum ? Convert.ChangeType(property.Value, property.ValueType, System.Globalization.CultureInfo.InvariantCulture) : property.Value);
         }
 
         /// <summary>
