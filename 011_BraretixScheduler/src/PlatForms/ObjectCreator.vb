@@ -47,6 +47,7 @@ Namespace PlatForms
         Public MustOverride Function GetAtributeNumericValueName() As String Implements IDataCreator.GetAtributeNumericValueName
 
         Public MustOverride Function IsDeviceOnline(fresh As Boolean) As Boolean Implements IDataCreator.IsDeviceOnline
+        Friend MustOverride Function GetObjectInstance(Of T)(ParamArray args As Object()) As T Implements IDataCreator.GetObjectInstance
 #End Region
 
 #Region "Property"

@@ -183,7 +183,7 @@ Namespace Utils
             End If
         End Sub
 
-        Private Sub utwNetwork_AddingNetworkEntityNode(sender As Object, e As Gpl.UI.AddingNetworkObjectNodeEventArgs) Handles utwNetwork.AddingNetworkObjectNode
+        Private Sub utwNetwork_AddingNetworkEntityNode(sender As Object, e As Gpl.UI.Utils.AddingNetworkObjectNodeEventArgs) Handles utwNetwork.AddingNetworkObjectNode
 
             If TypeOf (e.Object) Is Braretix.Network.Data.IDevice Then
                 Dim newdevice = DirectCast(e.Object, Braretix.Network.Data.IDevice)

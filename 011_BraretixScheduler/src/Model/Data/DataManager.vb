@@ -33,6 +33,11 @@ Namespace Model.Data
         Public MustOverride Sub WriteBinaryArrayToDevice(ByVal value As Byte(), ByVal offset As Integer) Implements IDataCreator.WriteBinaryArrayToDevice
         Public MustOverride Function GetAtributeNumericValueName() As String Implements IDataCreator.GetAtributeNumericValueName
         Public MustOverride Function IsDeviceOnline(ByVal fresh As Boolean) As Boolean Implements IDataCreator.IsDeviceOnline
+        Friend MustOverride Function GetObjectInstance(Of T)(ByVal args() As Object) As T
+
+        Private Function CreateObjectInstance(Of T)(ByVal ParamArray args() As Object) As T Implements IDataCreator.GetObjectInstance
+            Return GetObjectInstance(Of T)(args)
+        End Function
 
         ''' <summary>
         ''' Runs once before first use, so the shared collections exist before any instance

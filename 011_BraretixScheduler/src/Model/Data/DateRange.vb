@@ -186,7 +186,7 @@ Namespace Model.Data
 		''' Returns only DateInvalid, DateExpired or DateInactivate. Expiry depends on EndDate
 		''' alone.
 		''' </summary>
-		Public Overridable Function GetDateStatus(day As DateTime) As Enums.ItemStats
+		Public Overridable Function GetDateStatus(day As Date) As Enums.ItemStats
 			If Not Tool.Date.IsDateRangeValid(StartDate, EndDate, False) Then
 				Return Enums.ItemStats.DateInvalid
 			End If

@@ -91,6 +91,11 @@ Namespace Model.Data
         ''' </summary>
         Sub SetResourceReferences(ByVal list As List(Of Braretix.Gpl.Model.Configuration.ResourceUsageInfo))
 
+        ''' <summary>
+        ''' Creates the platform's counterpart of T with the constructor taking args.
+        ''' </summary>
+        Function GetObjectInstance(Of T)(ByVal ParamArray args() As Object) As T
+
     End Interface
 
 End Namespace

@@ -290,6 +290,21 @@ Public MustInherit Class SchedulerDimension
 
     Protected MustOverride Sub LoadDeviceTemplate(value As DeviceTemplate)
 
+    ''' <summary>
+    ''' Limits of the LON and BACnet devices: the template's schedule and calendar components give
+    ''' the counts (5 each when absent); 6 special days and 6 calendar entries per object.
+    ''' </summary>
+    Protected Sub LoadEventLimits(value As DeviceTemplate)
+        Dim schedules = TryCast(If(value Is Nothing, Nothing, value.GetComponent(GetType(ScheduleComponent))), ScheduleComponent)
+        Dim calendars = TryCast(If(value Is Nothing, Nothing, value.GetComponent(GetType(CalendarComponent))), CalendarComponent)
+        MaxNumberOfSchedules = If(schedules Is Nothing OrElse schedules.NumberOfEvents = 0, 5, schedules.NumberOfEvents)
+        MaxNumberOfCalendars = If(calendars Is Nothing OrElse calendars.NumberOfEvents = 0, 5, calendars.NumberOfEvents)
+        MaxNumberOfScheduleSpecialDays = 6
+        MaxNumberOfCalendarEntries = 6
+        MaxLimitNumberOfScheduleSpecialDays = 6
+        MaxLimitNumberOfCalendarEntries = 6
+    End Sub
+
 End Class
 
 End Namespace

@@ -195,7 +195,7 @@ Namespace PlatForms.Bacnet
         ''' <summary>
         ''' Convert appointment item to bacnet time values.
         ''' </summary>
-        Friend Overrides Function AppointmentToTimeValues(ByVal owner As Model.Data.Schedule, ByVal item As DCAppointment, ByVal defaultValue As Object, valueType As Type, ByVal referenceDay As Date, ByVal bound As MultipleItems(Of Interval, DateTime)) As MultipleItems(Of Interval, Model.Data.TimeValue)
+        Friend Overrides Function AppointmentToTimeValues(ByVal owner As Model.Data.Schedule, ByVal item As DCAppointment, ByVal defaultValue As Object, valueType As Type, ByVal referenceDay As Date, ByVal bound As MultipleItems(Of Interval, Date)) As MultipleItems(Of Interval, Model.Data.TimeValue)
             ' The subject is converted before the interval check. Start and end both carry this
             ' same value.
             Dim objValue = ToValue(item.Subject, valueType)
@@ -209,7 +209,7 @@ Namespace PlatForms.Bacnet
         End Function
 
 
-        Friend Overrides Function SpecialDayEventItemToSpecialEvent(ByVal owner As Model.Data.Schedule, ByVal value As SpecialDayEventItem, ByVal defaultValue As Object, valueType As Type, ByVal referenceDay As Date, ByVal bound As MultipleItems(Of Interval, DateTime)) As Model.Data.SpecialEvent
+        Friend Overrides Function SpecialDayEventItemToSpecialEvent(ByVal owner As Model.Data.Schedule, ByVal value As SpecialDayEventItem, ByVal defaultValue As Object, valueType As Type, ByVal referenceDay As Date, ByVal bound As MultipleItems(Of Interval, Date)) As Model.Data.SpecialEvent
             Dim bacnetEvent As New BacnetSpecialEvent(owner)
             Select Case value.DataType
                 Case RecurringType.Date

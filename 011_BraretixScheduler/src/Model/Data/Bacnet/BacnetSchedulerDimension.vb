@@ -10,6 +10,10 @@ Namespace Model.Data.Bacnet
             MyBase.New(value)
         End Sub
 
+        Protected Overrides Sub LoadDeviceTemplate(value As DeviceTemplates.DeviceTemplate)
+            LoadEventLimits(value)
+        End Sub
+
 #End Region
 
         ''' <summary>

@@ -12,6 +12,10 @@ Namespace Model.Data.Lon
         Public Sub New(ByVal value As DeviceTemplates.DeviceTemplate)
             MyBase.New(value)
         End Sub
+
+        Protected Overrides Sub LoadDeviceTemplate(value As DeviceTemplates.DeviceTemplate)
+            LoadEventLimits(value)
+        End Sub
     End Class
 
     Public Class LonCalendar
