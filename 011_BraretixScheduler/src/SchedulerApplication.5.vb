@@ -40,8 +40,7 @@ Partial Public Class SchedulerApplication
     Implements IDisposable
 
 #Region "Members"
-    Friend WithEvents StatusBar As Infragistics.Win.UltraWinStatusBar.UltraStatusBar
-    Friend WithEvents Toolbar As UltraToolbar
+    ' StatusBar and Toolbar: held in m_StatusBar and m_Toolbar behind the properties of SchedulerApplication.vb
 
 #End Region
 #Region " Event Implementations "
@@ -481,7 +480,7 @@ Partial Public Class SchedulerApplication
         ' The plugin's own device is tried first. The device picker is shown only when no platform
         ' resulted from it.
         If connectToPluginDevice Then
-            ConnectToPluginDevice()
+            Me.ConnectToPluginDevice()
 
             If PlatForm Is Nothing Then
                 SelectDevice()
@@ -621,7 +620,7 @@ Partial Public Class SchedulerApplication
         ' cancels any other action. Cancel, or closing the box, cancels.
         Select Case result
 
-            Case DataCheckResults.NoChange
+            Case DataCheckResults.NothingChanged
                 ' No save needed
             Case Else
                 ' The message argument is evaluated before button is read, so

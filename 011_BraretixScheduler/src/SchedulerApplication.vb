@@ -717,7 +717,7 @@ Partial Public Class SchedulerApplication
     ''' This always leaves ControlType as ScheduleType, whatever its value on entry.
     ''' </summary>
     Private Sub InitializeControlType()
-        If ControlType = ControlType.None Then
+        If ControlType = ControlType.NoneType Then
             ControlType = ControlType.CalendarType
         End If
         ControlType = ControlType.ScheduleType

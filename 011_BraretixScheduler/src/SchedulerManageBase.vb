@@ -402,7 +402,7 @@ Public Class SchedulerManageBase
 		End If
 
 		If (dataObject IsNot Nothing) Then
-			Dim name As String = If(dataObject.ObjectType = Model.Enums.ScheduleObjectType.Schedule, Application.PlatForm.GetScheduleKey(dataObject.Index), Application.PlatForm.GetCalendarKey(dataObject.Index))
+			Dim name As String = If(dataObject.ObjectType = UI.Enums.ControlType.ScheduleType, Application.PlatForm.GetScheduleKey(dataObject.Index), Application.PlatForm.GetCalendarKey(dataObject.Index))
 			Me.SelectedObject = New ListItem(dataObject, name, True)
 			Me.Application.SelectObject(SelectedObject)
 		End If

@@ -69,7 +69,7 @@ Public Class SchedulerManager
 
     Public Function GetFormat(xml As String, project As Project) As PortFormat Implements IScheduleTransformService.GetFormat
 
-        Dim s = ObjectCreator.GetObjectInstance(Of Schedule)(ScheduleType.Enumerated, -1)
+        Dim s = ObjectCreator.GetObjectInstance(Of Model.Data.Schedule)(ScheduleType.Enumerated, -1)
         DirectCast(s, ISchedulerBinaryObject).LoadXml(xml, False, False)
         ' Any LON schedule maps to SNVT_occupancy, whatever its type code.
         If TypeOf s Is LonSchedule Then

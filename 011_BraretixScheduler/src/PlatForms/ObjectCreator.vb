@@ -69,7 +69,7 @@ Namespace PlatForms
                 m_DateFormat = value
             End Set
         End Property
-        Public Property SchedulerDimension As SchedulerDimension
+        Public Property SchedulerDimension As SchedulerDimension Implements IDataCreator.SchedulerDimension
             Get
                 Return m_SchedulerDimension
             End Get
@@ -88,7 +88,7 @@ Namespace PlatForms
                 Return DataManager.m_Schedules
             End Get
         End Property
-        Public Property Device As IDevice
+        Public Property Device As IDevice Implements IDataCreator.Device
             Get
                 Return m_Device
             End Get

@@ -1126,7 +1126,7 @@ Public MustInherit Class PlatForm
         Dim buffer = Tool.Array.GetArrayInitializedByValue(Of Byte)(Me.SchedulerDimension.SchedulesLength + Me.SchedulerDimension.CalendarsLength, &HFF)
         RaiseEvent PropertyChanged(Me, New Model.Events.PropertyChangedArgs(Me, $"Preparing calendars and schedules binary data", "", "ActionProgress"))
 
-        Me.DataManager.Calendars.WriteData(buffer)
+        Me.DataManager.Calendars.WriteData(buffer, 0)
         RaiseEvent PropertyChanged(Me, New Model.Events.PropertyChangedArgs(Me, $"Preparing calendars and schedules binary data", "", "ActionProgress"))
 
         ' The schedule offset must equal CalendarsLength so the schedules land right after the
@@ -1179,7 +1179,7 @@ Public MustInherit Class PlatForm
     Protected Overridable Sub SaveScheduleToDevice(ByVal item As Schedule)
         Dim buffer As Byte()
         buffer = Tool.Array.GetArrayInitializedByValue(Of Byte)(Me.SchedulerDimension.ScheduleLength, &HFF)
-        item.WriteData(buffer)
+        item.WriteData(buffer, 0)
         ' Each object has its own length and flash offset from its index, so a single object is
         ' written without touching the others.
         Me.DataManager.WriteBinaryArrayToDevice(buffer, Me.SchedulerDimension.GetScheduleOffset(item.Index))
@@ -1215,7 +1215,7 @@ Public MustInherit Class PlatForm
     Protected Overridable Sub SaveCalendarToDevice(ByVal item As Calendar)
         Dim buffer As Byte()
         buffer = Tool.Array.GetArrayInitializedByValue(Of Byte)(Me.SchedulerDimension.CalendarLength, &HFF)
-        item.WriteData(buffer)
+        item.WriteData(buffer, 0)
         Me.DataManager.WriteBinaryArrayToDevice(buffer, Me.SchedulerDimension.GetCalendarOffset(item.Index))
         OnPropertyChanged(New Model.Events.PropertyChangedArgs(Me, $"Calendar {item.Index + 1} saved to device", "", "ActionProgress"))
     End Sub
@@ -1474,7 +1474,7 @@ Public MustInherit Class PlatForm
 		Dim crc32 = New Byte(Me.SchedulerDimension.GetCrc32Length() - 1) {}
 		Dim crc32XML = New Byte(Me.SchedulerDimension.GetCrc32Length() - 1) {}
 
-        Me.DataManager.CalculateCrc32(crc32, crc32XML)
+        Me.DataManager.CalculateCrc32(crc32, crc32XML, 0)
         Return New Generic.Couple(Of Byte(), Byte())(crc32, crc32XML)
     End Function
 
@@ -1767,13 +1767,13 @@ Public MustInherit Class PlatForm
         ' When neither TimeValue has StartWeekDay 255, the weekday-aware GetDate overload places
         ' the start and the end.
         If value1.StartWeekDay <> 255 AndAlso value2.StartWeekDay <> 255 Then
-            result = New DCAppointment(ownerIdentifier, key, day.GetDate(value1.Time.ToSystemDate, value1.StartWeekDay, True), day.GetDate(value2.Time.ToSystemDate, value2.StartWeekDay, False), value1.Value)
+            result = New DCAppointment(ownerIdentifier, key, Tool.[Date].GetDate(day, value1.Time.ToSystemDate, value1.StartWeekDay, True), Tool.[Date].GetDate(day, value2.Time.ToSystemDate, value2.StartWeekDay, False), value1.Value)
         ElseIf value1.Time.ToSystemDate() > value2.Time.ToSystemDate() Then
-            result = New DCAppointment(ownerIdentifier, key, day.GetDate(value1.Time.ToSystemDate), day.AddDays(1).GetDate(value2.Time.ToSystemDate), value1.Value)
+            result = New DCAppointment(ownerIdentifier, key, Tool.[Date].GetDate(day, value1.Time.ToSystemDate), Tool.[Date].GetDate(day.AddDays(1), value2.Time.ToSystemDate), value1.Value)
         ElseIf value1.Time.ToSystemDate = value2.Time.ToSystemDate Then
-            result = New DCAppointment(ownerIdentifier, key, day.GetDate(value1.Time.ToSystemDate), day.GetDate(value2.Time.ToSystemDate), value1.Value)
+            result = New DCAppointment(ownerIdentifier, key, Tool.[Date].GetDate(day, value1.Time.ToSystemDate), Tool.[Date].GetDate(day, value2.Time.ToSystemDate), value1.Value)
         Else
-            result = New DCAppointment(ownerIdentifier, key, day.GetDate(value1.Time.ToSystemDate), day.GetDate(value2.Time.ToSystemDate), value1.Value)
+            result = New DCAppointment(ownerIdentifier, key, Tool.[Date].GetDate(day, value1.Time.ToSystemDate), Tool.[Date].GetDate(day, value2.Time.ToSystemDate), value1.Value)
         End If
         Return (result)
     End Function
@@ -1788,7 +1788,7 @@ Public MustInherit Class PlatForm
     ''' <returns>A <see cref="DCAppointment" /> instance.</returns>
 	Friend Overridable Function TimeValuesToAppointment(ByVal ownerIdentifier As Integer, ByVal value1 As TimeValue,
 										   ByVal key As String, ByVal day As DateTime) As DCAppointment
-		Dim result = day.GetDate(value1.Time.ToSystemDate)
+		Dim result = Tool.[Date].GetDate(day, value1.Time.ToSystemDate)
 		Return (New DCAppointment(ownerIdentifier, key, result, GetTimeAtMidnight(result), value1.Value))
 	End Function
 

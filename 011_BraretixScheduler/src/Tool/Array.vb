@@ -4,6 +4,17 @@ Namespace Tool
 #Region "Array"
 Friend NotInheritable Class Array
 
+    ''' <summary>
+    ''' Returns an array of length items, each set to value.
+    ''' </summary>
+    Public Shared Function GetArrayInitializedByValue(Of T)(length As Int32, value As T) As T()
+        Dim reponse As T() = New T(length - 1) {}
+        For i As Integer = 0 To length - 1
+            reponse(i) = value
+        Next
+        Return reponse
+    End Function
+
     Protected Shared Property Logger() As NLog.Logger = NLog.LogManager.GetLogger(Utils.LoggerNameProvider.Model)
     ''' <summary>
     ''' This copies length items starting at offset, so defaultvalues needs at least offset + length

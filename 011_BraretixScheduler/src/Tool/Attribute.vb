@@ -73,7 +73,7 @@ Namespace Tool
             Dim returnedList As New List(Of T)
             Dim valueType As Type = GetType(T)
 
-            For Each value As Y In [Enum].GetValues(GetType(Y))
+            For Each value As Y In System.[Enum].GetValues(GetType(Y))
                 Dim attrValue As T = GetEnumMemberAttribute(Of T)(value)
                 ' Every member of Y needs a T attribute, since the property is read from the
                 ' attribute instance.
@@ -97,7 +97,7 @@ Namespace Tool
             Dim result As New List(Of T)
             Dim valueType As Type = GetType(T)
 
-            For Each value As Y In [Enum].GetValues(GetType(Y))
+            For Each value As Y In System.[Enum].GetValues(GetType(Y))
                 result.Add(GetEnumMemberAttribute(Of T)(value))
             Next
             Return result
@@ -208,7 +208,7 @@ Namespace Tool
         Public Shared Function ConvertToType(ByVal value As String, ByVal type As System.Type) As Object
 
             If type.IsEnum Then
-                For Each e As System.Enum In [Enum].GetValues(type)
+                For Each e As System.Enum In System.[Enum].GetValues(type)
                     ' The member name is tried before the display name. Both comparisons are
                     ' case-sensitive. When neither matches any member, Nothing is returned.
                     If e.ToString.Equals(value) Then

@@ -38,10 +38,10 @@ Friend NotInheritable Class Convert
         Dim size = Math.Min(length, temp.Length)
 
         If mode = Endianness.Little Then
-            Array.Reverse(temp)
+            System.Array.Reverse(temp)
         End If
 
-        Array.Copy(temp, 0, result, 0, size)
+        System.Array.Copy(temp, 0, result, 0, size)
 
         Return result
 
@@ -257,6 +257,30 @@ Friend NotInheritable Class Convert
         ' FormatException.
         Return System.Convert.ToSingle(ToLocalDecimalExpression(value))
 
+    End Function
+
+    ''' <summary>
+    ''' The plain conversions of System.Convert, for the callers inside Tool where Convert names
+    ''' this class.
+    ''' </summary>
+    Public Shared Function ToInt32(ByVal value As Object) As Integer
+        Return System.Convert.ToInt32(value)
+    End Function
+
+    Public Shared Function ToInt64(ByVal value As Object) As Long
+        Return System.Convert.ToInt64(value)
+    End Function
+
+    Public Shared Function ToDouble(ByVal value As Object) As Double
+        Return System.Convert.ToDouble(value)
+    End Function
+
+    Public Shared Function ToBoolean(ByVal value As Object) As Boolean
+        Return System.Convert.ToBoolean(value)
+    End Function
+
+    Public Shared Function ChangeType(ByVal value As Object, ByVal conversionType As Type) As Object
+        Return System.Convert.ChangeType(value, conversionType)
     End Function
 
     Public Shared Function ToByteArray(value As String) As Byte()

@@ -35,7 +35,7 @@ Namespace Tool
 
             ' Matches the DisplayNameAttribute.NumericValue of each enum member and falls back to
             ' Any when nothing matches.
-            For Each item As UI.Enums.StaticWeekMenu In [Enum].GetValues(GetType(UI.Enums.StaticWeekMenu))
+            For Each item As UI.Enums.StaticWeekMenu In System.[Enum].GetValues(GetType(UI.Enums.StaticWeekMenu))
                 Dim days As Model.Enums.DisplayNameAttribute = Attribute.GetDisplayNameAttribute(item)
 
                 If dayValue.Equals(Convert.ToInt32(days.NumericValue)) Then
@@ -51,7 +51,7 @@ Namespace Tool
             ' the month's first week row gives 0.
             Dim dayValue As Integer = value.Week.WeekNumber - GetFirstWeekNumberOfMonth(value.Month)
 
-            For Each item As UI.Enums.StaticWeekMenu In [Enum].GetValues(GetType(UI.Enums.StaticWeekMenu))
+            For Each item As UI.Enums.StaticWeekMenu In System.[Enum].GetValues(GetType(UI.Enums.StaticWeekMenu))
                 Dim days As Model.Enums.DisplayNameAttribute = Attribute.GetDisplayNameAttribute(item)
                 If dayValue.Equals(Convert.ToInt32(days.NumericValue)) Then
                     Return item
@@ -66,7 +66,7 @@ Namespace Tool
             ' Infragistics DayOfTheWeek.
             Dim dayOfTheWeekValue As Integer = value.DayOfWeek.DayOfTheWeek
 
-            For Each item As UI.Enums.StaticWeekDayMenu In [Enum].GetValues(GetType(UI.Enums.StaticWeekDayMenu))
+            For Each item As UI.Enums.StaticWeekDayMenu In System.[Enum].GetValues(GetType(UI.Enums.StaticWeekDayMenu))
                 If dayOfTheWeekValue.Equals(Convert.ToInt32(item)) Then
                     Return item
                 End If

@@ -353,7 +353,7 @@ Namespace Tool
 
         Public Shared Sub CheckNullItem(items As EnumEditorList)
             Dim tmplist As New List(Of EnumEditorItem)
-            For Each item In items
+            For Each item As EnumEditorItem In items
                 If item.DisplayName.Equals("Null") OrElse item.Index = -1 Then
                     tmplist.Add(item)
                 End If
@@ -361,7 +361,7 @@ Namespace Tool
 
             ' Matches are collected first and removed afterwards, because removing inside the For
             ' Each over items would break that enumeration.
-            For Each item In tmplist
+            For Each item As EnumEditorItem In tmplist
                 items.Remove(item)
             Next
 
@@ -510,7 +510,7 @@ Namespace Tool
         End Function
 
         Friend Shared Function GetFirstItemInList(Of T)() As T
-            For Each item In GetSortedValues(GetType(T))
+            For Each item As Object In GetSortedValues(GetType(T))
                 Return CType(item, T)
             Next
             Return Nothing
@@ -691,7 +691,7 @@ Namespace Tool
             End If
         End Sub
 
-        Public Shared Function ToString(Of T)(value As Integer, separator As String, lastSeparator As String, prefix As String, args() As Object) As String
+        Public Shared Function ToString(Of T)(value As Integer, separator As String, lastSeparator As String, prefix As String, ParamArray args() As Object) As String
             Dim result As String = String.Empty
             For Each item As System.Enum In GetSortedValues(GetType(T))
                 Dim val As Integer = Convert.ToInt32(item)

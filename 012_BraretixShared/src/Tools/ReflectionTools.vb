@@ -6,6 +6,17 @@ Namespace Tools
     ''' plus helpers that attach or detach event handlers by event name and method name.
     ''' </summary>
     Public NotInheritable Class ReflectionTools
+        ''' <summary>
+        ''' The type of the assembly-qualified name, or Nothing when its assembly cannot be loaded.
+        ''' </summary>
+        Public Shared Function GetTypeIfLoadable(ByVal typeName As String) As Type
+            Try
+                Return Type.GetType(typeName, False)
+            Catch ex As Exception
+                Return Nothing
+            End Try
+        End Function
+
         Public Shared Function IsTypeOf(ByVal type As Type, ByVal baseType As Type) As Boolean
             If type Is Nothing OrElse baseType Is Nothing Then Return False
             ' A generic base is routed to the generic check, because IsAssignableFrom never

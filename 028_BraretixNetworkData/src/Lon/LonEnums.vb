@@ -34,6 +34,7 @@ Namespace Lon
         NetworkImage
         MultipleResponseMode
         DeviceStateChangeEvent
+        BACKGROUND_TASK
     End Enum
 
     ''' <summary>

@@ -39,7 +39,7 @@ Namespace Model.Data
 
 
         Dim m_Index As Integer
-        Public Property Index As Integer
+        Public Property Index As Integer Implements ISchedulerBinaryObject.Index
             Get
                 Return Me.m_Index
             End Get
@@ -465,7 +465,7 @@ Namespace Model.Data
         End Property
 
         Dim m_BinaryCrc32 As Byte()
-        Public Property BinaryCrc32 As Byte()
+        Public Property BinaryCrc32 As Byte() Implements ISchedulerBinaryObject.BinaryCrc32
             Get
                 Return Me.m_BinaryCrc32
             End Get
@@ -475,7 +475,7 @@ Namespace Model.Data
         End Property
 
         Dim m_XmlCrc32 As Byte()
-        Public Property XmlCrc32 As Byte()
+        Public Property XmlCrc32 As Byte() Implements ISchedulerBinaryObject.XmlCrc32
             Get
                 Return Me.m_XmlCrc32
             End Get

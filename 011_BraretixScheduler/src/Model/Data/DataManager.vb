@@ -33,11 +33,7 @@ Namespace Model.Data
         Public MustOverride Sub WriteBinaryArrayToDevice(ByVal value As Byte(), ByVal offset As Integer) Implements IDataCreator.WriteBinaryArrayToDevice
         Public MustOverride Function GetAtributeNumericValueName() As String Implements IDataCreator.GetAtributeNumericValueName
         Public MustOverride Function IsDeviceOnline(ByVal fresh As Boolean) As Boolean Implements IDataCreator.IsDeviceOnline
-        Friend MustOverride Function GetObjectInstance(Of T)(ByVal args() As Object) As T
-
-        Private Function CreateObjectInstance(Of T)(ByVal ParamArray args() As Object) As T Implements IDataCreator.GetObjectInstance
-            Return GetObjectInstance(Of T)(args)
-        End Function
+        Friend MustOverride Function GetObjectInstance(Of T)(ByVal ParamArray args() As Object) As T Implements IDataCreator.GetObjectInstance
 
         ''' <summary>
         ''' Runs once before first use, so the shared collections exist before any instance
@@ -60,7 +56,7 @@ Namespace Model.Data
             End Set
         End Property
 
-        Public Property Device() As Braretix.Network.Data.IDevice
+        Public Property Device() As Braretix.Network.Data.IDevice Implements IDataCreator.Device
             Get
                 Return m_Device
             End Get
@@ -107,7 +103,7 @@ Namespace Model.Data
             End Set
         End Property
 
-        Public Property SchedulerDimension() As SchedulerDimension
+        Public Property SchedulerDimension() As SchedulerDimension Implements IDataCreator.SchedulerDimension
             Get
                 Return m_SchedulerDimension
             End Get

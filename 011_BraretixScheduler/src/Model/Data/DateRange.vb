@@ -210,7 +210,7 @@ Namespace Model.Data
         Public Shared Sub WriteDeviceFormatDateRangeXmlNode(ByVal value As Braretix.Network.Data.Bacnet.DateRange, ByVal parentNode As System.Xml.XmlElement, ByVal name As String)
             Dim DateRangeNode As System.Xml.XmlElement
             ' The XML form nests both dates under a new element called name.
-            DateRangeNode = Tool.Text.AddXmlNode(parentNode, name)
+            DateRangeNode = Tool.Text.AddXmlNode(parentNode, name, Nothing)
             Tool.Text.AddXmlNode(DateRangeNode, "StartDate", DateInfo.GetDeviceFormatDateText(value.StartDate))
             Tool.Text.AddXmlNode(DateRangeNode, "EndDate", DateInfo.GetDeviceFormatDateText(value.EndDate))
 

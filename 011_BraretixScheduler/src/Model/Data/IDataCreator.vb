@@ -94,6 +94,16 @@ Namespace Model.Data
         ''' <summary>
         ''' Creates the platform's counterpart of T with the constructor taking args.
         ''' </summary>
+        ''' <summary>
+        ''' Gets the object dimensions of the device.
+        ''' </summary>
+        ReadOnly Property SchedulerDimension() As SchedulerDimension
+
+        ''' <summary>
+        ''' Gets or sets the device.
+        ''' </summary>
+        Property Device() As IDevice
+
         Function GetObjectInstance(Of T)(ByVal ParamArray args() As Object) As T
 
     End Interface

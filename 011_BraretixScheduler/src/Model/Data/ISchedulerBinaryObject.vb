@@ -16,6 +16,17 @@ Namespace Model.Data
         ReadOnly Property ObjectType() As ControlType
 
         ''' <summary>
+        ''' Gets the index of the object in its collection.
+        ''' </summary>
+        ReadOnly Property Index() As Integer
+
+        ''' <summary>
+        ''' Gets the CRC32 of the binary and of the xml representation.
+        ''' </summary>
+        ReadOnly Property BinaryCrc32() As Byte()
+        ReadOnly Property XmlCrc32() As Byte()
+
+        ''' <summary>
         ''' Returns the xml representation of object.
         ''' </summary>
         ''' <param name="withVersion">Specifies of the version should be included or not.</param>

@@ -62,7 +62,7 @@ Namespace Model.Data
         End Property
 
         'Scheduler macro version 3 crc32 value
-        Public Property XmlCrc32 As Byte()
+        Public Property XmlCrc32 As Byte() Implements ISchedulerBinaryObject.XmlCrc32
             Get
                 Return m_XmlCrc32
             End Get
@@ -72,7 +72,7 @@ Namespace Model.Data
         End Property
 
         'Scheduler macro version 2 crc32 value
-        Public Property BinaryCrc32 As Byte()
+        Public Property BinaryCrc32 As Byte() Implements ISchedulerBinaryObject.BinaryCrc32
             Get
                 Return m_BinaryCrc32
             End Get
@@ -176,7 +176,7 @@ Namespace Model.Data
             End Set
         End Property
 
-        Public Property Index As Integer
+        Public Property Index As Integer Implements ISchedulerBinaryObject.Index
             Get
                 Return m_Index
             End Get
@@ -563,7 +563,7 @@ Namespace Model.Data
         ''' <param name="value">The time value reference to reset.</param>
         ''' <remarks></remarks>
         Public Sub ResetDefaultValue(value As [Shared].Properties.ObjectPropertyCollection(Of Network.Data.Bacnet.TimeValue))
-            For Each time As Bacnet.TimeValue In value
+            For Each time As TimeValue In value
                 ' Only EndOfPeriod entries take the default value; the rest keep theirs.
                 If time.EndOfPeriod Then
                     time.Value = Me.DefaultValue

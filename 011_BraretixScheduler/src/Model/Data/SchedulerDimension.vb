@@ -264,6 +264,14 @@ Public MustInherit Class SchedulerDimension
     End Function
 
     '********************************************************************************
+    ' Method Name : GetScheduleNameOffset
+    '********************************************************************************
+    Public Function GetScheduleNameOffset() As Integer
+        ' Equals the base schedule length, so the name follows the special days.
+        Return 391 + MaxNumberOfScheduleSpecialDays * 65
+    End Function
+
+    '********************************************************************************
     ' Method Name : GetCrc32Length
     '********************************************************************************
     Public Function GetCrc32Length() As Integer

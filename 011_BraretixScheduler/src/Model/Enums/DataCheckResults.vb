@@ -28,6 +28,11 @@ Namespace Model.Enums
         ''' Own bit, so it can be combined with the change flags above and tested separately.
         ''' </summary>
         QuitQuering = 8
+        ''' <summary>
+        ''' The data was edited without a device; DatabaseChanged marks a change held in the database.
+        ''' </summary>
+        OfflineWorking = 16
+        DatabaseChanged = 32
     End Enum
 
 End Namespace

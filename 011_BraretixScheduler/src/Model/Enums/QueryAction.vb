@@ -51,6 +51,10 @@ Namespace Model.Enums
         ''' Data should be transfered on to the device. 
         ''' </summary>
         ToDevice
+        ''' <summary>
+        ''' Only asks whether the current object may be changed; nothing is saved.
+        ''' </summary>
+        QueryCurrentObjectCanBeChanged
     End Enum
 
 End Namespace

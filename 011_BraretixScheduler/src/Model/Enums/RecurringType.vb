@@ -32,5 +32,19 @@ Namespace Model.Enums
         <DisplayName("Reference", 3, "Reference")> _
         Reference = 3
 
+        ''' <summary>
+        ''' Every year on a month and day; every month on a day.
+        ''' </summary>
+        <DisplayName("Year", 4, "Year")> _
+        Year = 4
+        <DisplayName("Month", 5, "Month")> _
+        Month = 5
+
+        ''' <summary>
+        ''' An entry whose type byte is unconfigured (&amp;HFF) in the device.
+        ''' </summary>
+        <DisplayName("Unconfigure", 255, "Unconfigure")> _
+        Unconfigure = 255
+
     End Enum
 End Namespace

@@ -42,6 +42,11 @@ Namespace UI.Enums
         <Tool(ControlType.CalendarType, "Calendar", 1, ToolIds.None, _
             New ToolIds() {ToolIds.ControlType}, GetType(StateButtonTool), "ControlType", New Boolean() {False})> _
         CalendarType = 1
+
+        ''' <summary>
+        ''' Neither a schedule nor a calendar is shown.
+        ''' </summary>
+        NoneType = -1
     End Enum
 
 End Namespace

@@ -260,7 +260,7 @@ Namespace UI.Items
 #End Region
 
 #Region "Methods: Creation & Changing"
-        Public Sub New(app As SchedulerApplication, value As Object, subValues As Object())
+        Public Sub New(app As SchedulerApplication, value As Object, ParamArray subValues As Object())
             MyBase.New(value, subValues)
             ' Set before the ID is taken. The change handler needs Application to be in place for
             ' later status checks.

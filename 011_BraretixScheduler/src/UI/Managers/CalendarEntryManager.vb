@@ -391,15 +391,15 @@ Namespace UI.Managers
                 iter = iter + 1
             End While
 
-            SetDefaultItemByNumericValue(ComboBoxPriority, 16)
+            Tool.[Enum].SetDefaultItemByNumericValue(ComboBoxPriority, 16)
         End Sub
 
         Protected Sub FillWeek()
-            FillComboWithEnum(Of UI.Enums.StaticWeekMenu)(CalendarEntryProperties.ComboBoxWeek, 255)
+            Tool.[Enum].FillComboWithEnum(Of UI.Enums.StaticWeekMenu)(CalendarEntryProperties.ComboBoxWeek, 255)
         End Sub
 
         Private Sub FillWeekDay()
-            FillComboWithEnum(Of UI.Enums.StaticWeekDayMenu)(CalendarEntryProperties.ComboBoxWeekDay, 255)
+            Tool.[Enum].FillComboWithEnum(Of UI.Enums.StaticWeekDayMenu)(CalendarEntryProperties.ComboBoxWeekDay, 255)
         End Sub
 
         ''' <summary>
@@ -440,7 +440,7 @@ Namespace UI.Managers
             ' and sets the panels and defaults for CalendarEntryProperties.RecurringType.
             Me.Manual = False
 
-            SetDefaultItemByNumericValue(ComboBoxType, CalendarEntryProperties.RecurringType)
+            Tool.[Enum].SetDefaultItemByNumericValue(ComboBoxType, CalendarEntryProperties.RecurringType)
 
             CalendarEntryProperties.PanelHead.Visible = CalendarEntryProperties.TypeChangeable
         End Sub
@@ -448,12 +448,12 @@ Namespace UI.Managers
         Public Function CreateNewItem() As SpecialDayEventItem
             Initialize()
 
-            SetDefaultItemByNumericValue(ComboBoxRecurringType, 0)
+            Tool.[Enum].SetDefaultItemByNumericValue(ComboBoxRecurringType, 0)
 
             TextBoxName.Text = "New Item"
             ' Day 1 is selected before GetItem reads the controls, so the new item starts on that
             ' day.
-            SetDefaultItemByNumericValue(ComboBoxDay, 1)
+            Tool.[Enum].SetDefaultItemByNumericValue(ComboBoxDay, 1)
             ResultValue = GetItem("New Item")
             Return ResultValue
         End Function
@@ -505,7 +505,7 @@ Namespace UI.Managers
         Private Function GetThisDayItems(ByVal value As DayCollectionAnalyser) As List(Of SpecialDayEventItem)
 
             Dim rValue As New List(Of SpecialDayEventItem)
-            SetDefaultItemByNumericValue(ComboBoxRecurringType, 0)
+            Tool.[Enum].SetDefaultItemByNumericValue(ComboBoxRecurringType, 0)
 
             For Each item As Infragistics.Win.UltraWinSchedule.Day In value.TheseDays
                 ' Initialize clears ResultValue, so GetItem builds a separate item for each day.
@@ -525,12 +525,12 @@ Namespace UI.Managers
 
         Private Function GetDayOfMonthItems(ByVal value As DayCollectionAnalyser) As List(Of SpecialDayEventItem)
             Dim rValue As New List(Of SpecialDayEventItem)
-            SetDefaultItemByNumericValue(ComboBoxRecurringType, 0)
+            Tool.[Enum].SetDefaultItemByNumericValue(ComboBoxRecurringType, 0)
 
             For Each dayOfMonth As Integer In value.DaysOfMonth
                 Initialize()
                 TextBoxName.Text = MonthViewMenu.DayOfMonth.ToString & dayOfMonth
-                SetDefaultItemByNumericValue(ComboBoxDay, dayOfMonth)
+                Tool.[Enum].SetDefaultItemByNumericValue(ComboBoxDay, dayOfMonth)
                 rValue.Add(GetItem(String.Format("{0} Day Of Month", GetOrdinalNumber(dayOfMonth))))
             Next
 
@@ -539,12 +539,12 @@ Namespace UI.Managers
 
         Private Function GetWeekDayItems(ByVal value As DayCollectionAnalyser) As List(Of SpecialDayEventItem)
             Dim rValue As New List(Of SpecialDayEventItem)
-            SetDefaultItemByNumericValue(ComboBoxRecurringType, 0)
+            Tool.[Enum].SetDefaultItemByNumericValue(ComboBoxRecurringType, 0)
 
             For Each weekDay As DayOfWeekEnum In value.WeekDays
                 Initialize()
                 TextBoxName.Text = String.Concat(MonthViewMenu.WeekDay.ToString, weekDay.ToString)
-                SetDefaultItemByNumericValue(ComboBoxWeekDay, CInt(weekDay))
+                Tool.[Enum].SetDefaultItemByNumericValue(ComboBoxWeekDay, CInt(weekDay))
                 rValue.Add(GetItem(String.Format("{0}", weekDay.ToString())))
             Next
 
@@ -554,19 +554,19 @@ Namespace UI.Managers
         Private Function GetWeekDayOfMonthItems(ByVal value As DayCollectionAnalyser) As List(Of SpecialDayEventItem)
             Dim rValue As New List(Of SpecialDayEventItem)
 
-            SetDefaultItemByNumericValue(ComboBoxRecurringType, 0)
+            Tool.[Enum].SetDefaultItemByNumericValue(ComboBoxRecurringType, 0)
 
             For Each monthIndex As Integer In value.WeekDaysInMonth.Keys
                 Dim list As List(Of DayOfWeekEnum) = value.WeekDaysInMonth(monthIndex)
                 ' Month keys are turned into members by position through GetEnumByIndex. The combo
                 ' is then selected by the member's numeric value.
-                Dim innerMonth As StaticMonthMenu = GetEnumByIndex(Of StaticMonthMenu)(monthIndex)
+                Dim innerMonth As StaticMonthMenu = Tool.[Enum].GetEnumByIndex(Of StaticMonthMenu)(monthIndex)
 
                 For Each weekDay As DayOfWeekEnum In list
                     Initialize()
                     TextBoxName.Text = String.Concat(MonthViewMenu.WeekDay.ToString, weekDay.ToString)
-                    SetDefaultItemByNumericValue(ComboBoxWeekDay, CInt(weekDay))
-                    SetDefaultItemByNumericValue(ComboBoxMonth, CInt(innerMonth))
+                    Tool.[Enum].SetDefaultItemByNumericValue(ComboBoxWeekDay, CInt(weekDay))
+                    Tool.[Enum].SetDefaultItemByNumericValue(ComboBoxMonth, CInt(innerMonth))
                     rValue.Add(GetItem(String.Format("{0} in {1}", weekDay.ToString(), innerMonth.ToString())))
                 Next
             Next
@@ -577,12 +577,12 @@ Namespace UI.Managers
         Private Function GetWeekItems(ByVal value As DayCollectionAnalyser) As List(Of SpecialDayEventItem)
 
             Dim rValue As New List(Of SpecialDayEventItem)
-            SetDefaultItemByNumericValue(ComboBoxRecurringType, CInt(RecurringType.WeekAndDay))
+            Tool.[Enum].SetDefaultItemByNumericValue(ComboBoxRecurringType, CInt(RecurringType.WeekAndDay))
 
             For Each item As StaticWeekMenu In value.Weeks
                 Initialize()
                 TextBoxName.Text = RecurringType.WeekAndDay.ToString & item.ToString
-                SetDefaultItemByNumericValue(ComboBoxWeek, CInt(item))
+                Tool.[Enum].SetDefaultItemByNumericValue(ComboBoxWeek, CInt(item))
                 Dim Enum_Week_Attr As Attributes.ToolAttribute = GetEnumMemberAttribute(Of Attributes.ToolAttribute)(item)
                 ' The ordinal comes from the ToolAttribute NumericValue of the week member, not
                 ' from the member's own value.
@@ -595,17 +595,17 @@ Namespace UI.Managers
         Private Function GetWeekOfMonthItems(ByVal value As DayCollectionAnalyser) As List(Of SpecialDayEventItem)
 
             Dim rValue As New List(Of SpecialDayEventItem)
-            SetDefaultItemByNumericValue(ComboBoxRecurringType, CInt(RecurringType.WeekAndDay))
+            Tool.[Enum].SetDefaultItemByNumericValue(ComboBoxRecurringType, CInt(RecurringType.WeekAndDay))
 
             For Each monthIndex As Integer In value.WeeksInMonth.Keys
                 Dim list As List(Of StaticWeekMenu) = value.WeeksInMonth(monthIndex)
-                Dim innerMonth As StaticMonthMenu = GetEnumByIndex(Of StaticMonthMenu)(monthIndex)
+                Dim innerMonth As StaticMonthMenu = Tool.[Enum].GetEnumByIndex(Of StaticMonthMenu)(monthIndex)
 
                 For Each item As StaticWeekMenu In list
                     Initialize()
                     TextBoxName.Text = RecurringType.WeekAndDay.ToString & item.ToString
-                    SetDefaultItemByNumericValue(ComboBoxWeek, CInt(item))
-                    SetDefaultItemByNumericValue(ComboBoxMonth, CInt(innerMonth))
+                    Tool.[Enum].SetDefaultItemByNumericValue(ComboBoxWeek, CInt(item))
+                    Tool.[Enum].SetDefaultItemByNumericValue(ComboBoxMonth, CInt(innerMonth))
                     Dim Enum_Week_Attr As Attributes.ToolAttribute = GetEnumMemberAttribute(Of Attributes.ToolAttribute)(item)
                     rValue.Add(GetItem(String.Format("{0} Week in {1}", GetOrdinalNumber(CInt(Enum_Week_Attr.NumericValue)), innerMonth.ToString)))
                 Next
@@ -616,7 +616,7 @@ Namespace UI.Managers
 
         Private Function GetThisWeekItems(ByVal value As DayCollectionAnalyser) As List(Of SpecialDayEventItem)
             Dim rValue As New List(Of SpecialDayEventItem)
-            SetDefaultItemByNumericValue(ComboBoxRecurringType, CInt(RecurringType.DateRange))
+            Tool.[Enum].SetDefaultItemByNumericValue(ComboBoxRecurringType, CInt(RecurringType.DateRange))
 
             For Each item As ConnectedDays In value.TheseWeeks.Values
                 Initialize()
@@ -632,7 +632,7 @@ Namespace UI.Managers
         Private Function GetDateRangeItems(ByVal value As DayCollectionAnalyser) As List(Of SpecialDayEventItem)
 
             Dim rValue As New List(Of SpecialDayEventItem)
-            SetDefaultItemByNumericValue(ComboBoxRecurringType, CInt(RecurringType.DateRange))
+            Tool.[Enum].SetDefaultItemByNumericValue(ComboBoxRecurringType, CInt(RecurringType.DateRange))
 
             For Each item As ConnectedDays In value.DateRanges
                 Initialize()
@@ -655,7 +655,7 @@ Namespace UI.Managers
         Private Function GetDateRangeOfMonthItems(ByVal value As DayCollectionAnalyser) As List(Of SpecialDayEventItem)
 
             Dim rValue As New List(Of SpecialDayEventItem)
-            SetDefaultItemByNumericValue(ComboBoxRecurringType, CInt(RecurringType.DateRange))
+            Tool.[Enum].SetDefaultItemByNumericValue(ComboBoxRecurringType, CInt(RecurringType.DateRange))
 
             For Each item As MultipleItems(Of Interval, Integer) In value.DateRangesOfMonth
                 Initialize()
@@ -727,7 +727,7 @@ Namespace UI.Managers
                     ' calendars in the order of DataManager.Calendars.Keys. When no key matches
                     ' ReferenceIndex, the type, calendar and name are left as they were.
                     If item.ReferenceIndex = Application.PlatForm.DataManager.Calendars.Keys(i) Then
-                        SetDefaultItemByName(ComboBoxType, RecurringType.Reference.ToString())
+                        Tool.[Enum].SetDefaultItemByName(ComboBoxType, RecurringType.Reference.ToString())
                         CalendarEntryProperties.ComboBoxCalendar.SelectedIndex = i
                         TextBoxName.Text = item.Name
 
@@ -753,27 +753,27 @@ Namespace UI.Managers
         Public Function StaticDays(ByVal value As Attributes.ToolAttribute) As SpecialDayEventItem
             Dim innerDay As StaticDayMenu = CInt(value.Item)
             Initialize()
-            SetDefaultItemByNumericValue(ComboBoxRecurringType, 0)
+            Tool.[Enum].SetDefaultItemByNumericValue(ComboBoxRecurringType, 0)
             TextBoxName.Text = MonthViewMenu.DayOfMonth.ToString & innerDay.ToString
-            SetDefaultItemByNumericValue(ComboBoxDay, CInt(innerDay))
+            Tool.[Enum].SetDefaultItemByNumericValue(ComboBoxDay, CInt(innerDay))
             Return GetItem(String.Format("{0}", innerDay.ToString))
         End Function
 
         Public Function StaticWeekDays(ByVal value As Attributes.ToolAttribute) As SpecialDayEventItem
             Dim innerDay As StaticWeekDayMenu = CInt(value.Item)
             Initialize()
-            SetDefaultItemByNumericValue(ComboBoxRecurringType, 0)
+            Tool.[Enum].SetDefaultItemByNumericValue(ComboBoxRecurringType, 0)
             TextBoxName.Text = MonthViewMenu.WeekDay.ToString & innerDay.ToString
-            SetDefaultItemByNumericValue(ComboBoxWeekDay, CInt(innerDay))
+            Tool.[Enum].SetDefaultItemByNumericValue(ComboBoxWeekDay, CInt(innerDay))
             Return GetItem(String.Format("{0}", innerDay.ToString))
         End Function
 
         Public Function StaticWeeks(ByVal value As Attributes.ToolAttribute) As SpecialDayEventItem
             Dim innerWeek As StaticWeekMenu = CInt(value.Item)
             Initialize()
-            SetDefaultItemByNumericValue(ComboBoxRecurringType, CInt(RecurringType.WeekAndDay))
+            Tool.[Enum].SetDefaultItemByNumericValue(ComboBoxRecurringType, CInt(RecurringType.WeekAndDay))
             TextBoxName.Text = MonthViewMenu.Week.ToString & innerWeek.ToString
-            SetDefaultItemByNumericValue(ComboBoxWeek, CInt(innerWeek))
+            Tool.[Enum].SetDefaultItemByNumericValue(ComboBoxWeek, CInt(innerWeek))
             Return GetItem(String.Format("{0}", innerWeek.ToString))
         End Function
 
@@ -1060,7 +1060,7 @@ Namespace UI.Managers
                 Dim combobox As ComboBox = TryCast(Obj, ComboBox)
 
                 If Not combobox Is Nothing Then
-                    SetDefaultItemByName(combobox, "Any")
+                    Tool.[Enum].SetDefaultItemByName(combobox, "Any")
                 Else
                     ResetComboBoxToAny(Obj.Controls)
                 End If
@@ -1206,7 +1206,7 @@ Namespace UI.Managers
             ' Edit commands apply only to the name box, and only while this manager has focus.
             If e.Owner Is Me.TextBoxName AndAlso Me.Focused Then
 
-                Select Case GetEnumValueByString(Of EditMenu)(e.Command.Item.ToString())
+                Select Case Tool.[Enum].GetEnumValueByString(Of EditMenu)(e.Command.Item.ToString())
                     Case EditMenu.Copy
                         My.Computer.Clipboard.Clear()
                         My.Computer.Clipboard.SetText(Me.TextBoxName.SelectedText)

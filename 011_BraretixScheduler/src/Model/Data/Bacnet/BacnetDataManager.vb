@@ -42,7 +42,7 @@ Namespace Model.Data.Bacnet
             Instance = Me
         End Sub
 
-        Friend Overrides Function GetObjectInstance(Of T)(ByVal args() As Object) As T
+        Friend Overrides Function GetObjectInstance(Of T)(ByVal ParamArray args() As Object) As T
             Return GetInstance(Of T)(args)
         End Function
 

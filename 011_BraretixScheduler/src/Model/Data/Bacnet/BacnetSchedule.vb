@@ -144,7 +144,7 @@ Namespace Model.Data.Bacnet
         ''' its data.
         ''' </summary>
         Protected Overrides Function IsDataNull() As Boolean
-            If Me.Name.Equals(Schedule.GetDefaultName(Index)) = False Then Return False
+            If Me.Name.Equals(GetDefaultName(Index)) = False Then Return False
             Return MyBase.IsDataNull()
         End Function
 

@@ -87,12 +87,12 @@ Namespace Model.Data.IP
         Public Overrides Function GetDateStatus(day As System.DateTime) As Model.Enums.ItemStats
 
             If Not [Date].IsDateRangeValid(StartDate, EndDate, True) Then
-                Return ItemStats.DateInvalid
+                Return Model.Enums.ItemStats.DateInvalid
             End If
 
             ' The result is only invalid, expired or inactive: expired when the end date has
             ' expired, otherwise inactive. IIf returns an Object, hence the CInt.
-            Return CInt(IIf(EndDate.GetDateStatus(day) = ItemStats.DateExpired, ItemStats.DateExpired, ItemStats.DateInactivate))
+            Return CInt(IIf(EndDate.GetDateStatus(day) = Model.Enums.ItemStats.DateExpired, Model.Enums.ItemStats.DateExpired, Model.Enums.ItemStats.DateInactivate))
         End Function
 
         Public Overrides Sub CheckError()

@@ -337,7 +337,7 @@ Namespace Model.Data.IP
                     End If
                     ' Exception-day values have no weekday of their own, so they are stamped with
                     ' today's day.
-                    tv.StartWeekDay = DateTime.Today.DayOfWeek
+                    tv.StartWeekDay = Date.Today.DayOfWeek
                 Next
             Next
 

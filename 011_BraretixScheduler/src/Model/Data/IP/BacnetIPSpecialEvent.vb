@@ -89,7 +89,7 @@ Public Class BacnetIPSpecialEvent
         Dim temp As New SortedDictionary(Of String, TimeValue)
 
         For Each ipTimeValue As BacnetIPTimeValue In Me.ListOfTimeValues
-            Dim hour As DateTime = ipTimeValue.Time.ToSystemDate()
+            Dim hour As Date = ipTimeValue.Time.ToSystemDate()
             Dim key As String = hour.ToString("HH:mm:ss")
 
             ' The value #00:00 would crush the resolution value

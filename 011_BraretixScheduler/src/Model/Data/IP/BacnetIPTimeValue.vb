@@ -22,7 +22,7 @@ Public Class BacnetIPTimeValue
         StartWeekDay = CType(255, DayOfWeek)
     End Sub
 
-    Public Sub New(owner As BacnetIPSchedule, time As DateTime, value As Object)
+    Public Sub New(owner As BacnetIPSchedule, time As Date, value As Object)
         Me.New(owner)
         Me.Value = value
         ' Milliseconds become hundredths by integer division: 999 ms gives 99.

@@ -38,7 +38,7 @@ Namespace Model.Data.Lon
             Instance = Me
         End Sub
 
-        Friend Overrides Function GetObjectInstance(Of T)(args() As Object) As T
+        Friend Overrides Function GetObjectInstance(Of T)(ParamArray args() As Object) As T
             Return GetInstance(Of T)(args)
         End Function
 
