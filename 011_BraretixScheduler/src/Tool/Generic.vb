@@ -63,7 +63,7 @@ Public NotInheritable Class Generic
 
     End Function
 
-    Public Shared Function LoadGenericManager(ByVal typevalue As Type, genericManagerName As String, args As Object()) As Object
+    Public Shared Function LoadGenericManager(ByVal typevalue As Type, genericManagerName As String, ParamArray args As Object()) As Object
 
         ' Only instance creation is guarded. If no type matches, MakeGenericType is called on
         ' Nothing and throws. The found type must take exactly one type parameter.
@@ -155,6 +155,9 @@ Public NotInheritable Class Generic
         ''' Keys and values pair by index. value must be at least as long as key, and a duplicate
         ''' key throws from Dictionary.Add.
         ''' </summary>
+        Public Sub New()
+        End Sub
+
         Public Sub New(key() As T, value() As V)
             For i = 0 To key.Length - 1
                 MyBase.Add(key(i), value(i))

@@ -258,7 +258,7 @@ Namespace UI
     Private Sub ApplicationPropertyChanged(ByVal sender As Object, ByVal e As Model.Events.PropertyChangedArgs)
       Select Case e.PropertyName
 
-        Case NameOf(SchedulerApplication.SelectedDataObject)
+        Case "SelectedDataObject"
           If TypeOf e.NewPropertyValue Is Model.Data.Schedule Then
             Me.Schedule = CType(e.NewPropertyValue, Model.Data.Schedule)
           End If
@@ -271,25 +271,25 @@ Namespace UI
       Select Case e.PropertyName
         Case "ListViewNoItemSelected"
           Me.TableEventEditorManager.Clear()
-        Case NameOf(DCAppointment.SelectedAppointments), NameOf(Model.Data.Schedule.EventAgentKey)
+        Case "SelectedAppointments", NameOf(Model.Data.Schedule.EventAgentKey)
           ' Selection and agent-key changes are passed on only while the schedule control type is
           ' active.
           If Application.ControlType = ControlType.ScheduleType Then
             RaiseEvent PropertyChanged(Me, e)
           End If
-        Case "MoveSelctedItems", NameOf(ScheduleDefaultValueManager.TypeCode), NameOf(TableEventEditorManager.TimeSlotSelection), NameOf(Managers.CalendarEntryManager.AfterAppointmentEdited), NameOf(Managers.CalendarEntryManager.BeforeAppointmentEdited), NameOf(ScheduleDefaultValueManager.Type)
+        Case "MoveSelctedItems", "TypeCode", "TimeSlotSelection", "AfterAppointmentEdited", "BeforeAppointmentEdited", "Type"
           RaiseEvent PropertyChanged(Me, e)
-        Case NameOf(WeekViewManager.ItemSelection)
+        Case "ItemSelection"
           If Application.ControlType = ControlType.ScheduleType Then
             RaiseEvent PropertyChanged(Me, e)
             SetSelectionDays()
           End If
-        Case NameOf(DCAppointment.ListViewItem)
+        Case "ListViewItem"
           ListViewManager.UpdateItems(DirectCast(e.Owner, SpecialDayEventItem))
           SetSelectionDays()
-        Case NameOf(ScheduleDefaultValueManager.DefaultValueChanged)
+        Case "DefaultValueChanged"
           RaiseEvent PropertyChanged(Me, e)
-        Case NameOf(TableEventEditorManager.ItemSelectionChanged)
+        Case "ItemSelectionChanged"
           If Application.ControlType = ControlType.ScheduleType Then
             Me.TableEventEditorManager.OnItemSelectionChanged(e)
           End If

@@ -9,6 +9,10 @@ Namespace Model.Enums
         Less = 1
         Equals = 2
         Greater = &H4
+        ''' <summary>
+        ''' The items link back to one another.
+        ''' </summary>
+        Circular = &H8
     End Enum
 
 End Namespace

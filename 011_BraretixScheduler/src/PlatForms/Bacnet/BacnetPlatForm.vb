@@ -23,7 +23,7 @@ Namespace PlatForms.Bacnet
         Inherits PlatForm
 
 #Region "Private Fields"
-        Private m_DateOfLastStateRefresh As DateTime
+        Private m_DateOfLastStateRefresh As Date
         Private m_CurrentRefreshStateTask As Task
 #End Region
 
@@ -201,7 +201,7 @@ Namespace PlatForms.Bacnet
             Dim objValue = ToValue(item.Subject, valueType)
             CheckDateIntervalInDay(item, referenceDay, bound)
 
-            Dim bacnetTimeValues As New MultipleItems(Of Interval, TimeValue)(Parameters(Interval.Start, Interval.End), Parameters(Of TimeValue)(
+            Dim bacnetTimeValues As New MultipleItems(Of Interval, Model.Data.TimeValue)(Parameters(Interval.Start, Interval.End), Parameters(Of Model.Data.TimeValue)(
                     New BacnetTimeValue(owner, item.StartDateTime, objValue),
                     New BacnetTimeValue(owner, item.EndDateTime, objValue)))
             SetDefaultValue(bacnetTimeValues, defaultValue, valueType)
@@ -250,7 +250,7 @@ Namespace PlatForms.Bacnet
             ' The refresh is throttled in two ways: at most once per
             ' DeviceStateRefreshThrottleInterval milliseconds, and never while an earlier refresh
             ' task is still running.
-            If DateTime.Now.Subtract(m_DateOfLastStateRefresh).TotalMilliseconds > DeviceStateRefreshThrottleInterval AndAlso (m_CurrentRefreshStateTask Is Nothing OrElse m_CurrentRefreshStateTask.IsCompleted) Then
+            If Date.Now.Subtract(m_DateOfLastStateRefresh).TotalMilliseconds > DeviceStateRefreshThrottleInterval AndAlso (m_CurrentRefreshStateTask Is Nothing OrElse m_CurrentRefreshStateTask.IsCompleted) Then
                 If m_CurrentRefreshStateTask IsNot Nothing Then
                     m_CurrentRefreshStateTask.Dispose()
                 End If
@@ -270,7 +270,7 @@ Namespace PlatForms.Bacnet
                                                          End If
                                                      End Sub)
                 ' The timestamp marks when the refresh started, not when it finished.
-                m_DateOfLastStateRefresh = DateTime.Now
+                m_DateOfLastStateRefresh = Date.Now
             End If
             ' The checks run in order: a closed connection, then database offline, then the BACnet
             ' state. Without a BACnet service the result is False.

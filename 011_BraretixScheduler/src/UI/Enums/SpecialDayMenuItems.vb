@@ -126,7 +126,7 @@ Namespace UI.Enums
         Public Function IsInsideRange(ByVal value As DateTime) As Boolean
             ' The time is stripped first, so any time on the end day counts as inside. For
             ' example, the 5th at 18:00 is inside a range ending on the 5th at 00:00.
-            Dim reducedDate As DateTime = Scheduler.Tool.Date.BegainningOfDay(value)
+            Dim reducedDate As DateTime = Scheduler.Tool.Date.BegainningOfDay(value, 0)
             If reducedDate >= Me.StartDate AndAlso reducedDate <= Me.EndDate Then
                 Return True
             Else

@@ -657,7 +657,7 @@ Namespace UI.Managers
             Dim rValue As New List(Of SpecialDayEventItem)
             Tool.[Enum].SetDefaultItemByNumericValue(ComboBoxRecurringType, CInt(RecurringType.DateRange))
 
-            For Each item As MultipleItems(Of Interval, Integer) In value.DateRangesOfMonth
+            For Each item As Tool.Generic.MultipleItems(Of Interval, Integer) In value.DateRangesOfMonth
                 Initialize()
 
                 TextBoxName.Text = String.Format( _
@@ -751,7 +751,7 @@ Namespace UI.Managers
         End Sub
 
         Public Function StaticDays(ByVal value As Attributes.ToolAttribute) As SpecialDayEventItem
-            Dim innerDay As StaticDayMenu = CInt(value.Item)
+            Dim innerDay As StaticDayMenu = CInt(CObj(value.Item))
             Initialize()
             Tool.[Enum].SetDefaultItemByNumericValue(ComboBoxRecurringType, 0)
             TextBoxName.Text = MonthViewMenu.DayOfMonth.ToString & innerDay.ToString
@@ -760,7 +760,7 @@ Namespace UI.Managers
         End Function
 
         Public Function StaticWeekDays(ByVal value As Attributes.ToolAttribute) As SpecialDayEventItem
-            Dim innerDay As StaticWeekDayMenu = CInt(value.Item)
+            Dim innerDay As StaticWeekDayMenu = CInt(CObj(value.Item))
             Initialize()
             Tool.[Enum].SetDefaultItemByNumericValue(ComboBoxRecurringType, 0)
             TextBoxName.Text = MonthViewMenu.WeekDay.ToString & innerDay.ToString
@@ -769,7 +769,7 @@ Namespace UI.Managers
         End Function
 
         Public Function StaticWeeks(ByVal value As Attributes.ToolAttribute) As SpecialDayEventItem
-            Dim innerWeek As StaticWeekMenu = CInt(value.Item)
+            Dim innerWeek As StaticWeekMenu = CInt(CObj(value.Item))
             Initialize()
             Tool.[Enum].SetDefaultItemByNumericValue(ComboBoxRecurringType, CInt(RecurringType.WeekAndDay))
             TextBoxName.Text = MonthViewMenu.Week.ToString & innerWeek.ToString

@@ -436,7 +436,7 @@ Namespace UI.Managers
         ''' The menu must hold a tool keyed by the enum member's name. An empty caption disables the
         ''' tool and leaves its previous caption in place.
         ''' </summary>
-        Private Sub SetMenuTool(ByVal menu As PopupMenuTool, ByVal index As [Enum], ByVal caption As String)
+        Private Sub SetMenuTool(ByVal menu As PopupMenuTool, ByVal index As System.[Enum], ByVal caption As String)
             Dim tool As ToolBase = menu.Tools.Item(index.ToString)
             If Not String.IsNullOrEmpty(caption) Then
                 tool.SharedProps.Enabled = True

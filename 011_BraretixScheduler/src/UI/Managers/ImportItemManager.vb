@@ -122,7 +122,7 @@ Namespace UI.Managers
             ''' The list stays empty until FillItems is called.
             ''' </summary>
             Private Sub Initialization()
-                Form = New Forms.ImportItem()
+                Form = New Braretix.Scheduler.ImportItem()
                 ' This must come before AddHandlers, which subscribes to m_ComboBoxItems.
                 ComboBoxItems = Form.ComboBoxItems
                 AddHandlers()

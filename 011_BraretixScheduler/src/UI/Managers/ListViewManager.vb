@@ -200,7 +200,7 @@ Namespace UI.Managers
             If e.Owner Is Me.ListView OrElse TypeOf e.Owner Is UltraMonthViewMulti Then
                 If Me.Focused Then
                     Me.ListView.Select()
-                    Dim item As EditMenu = e.Command.Item.ToString.GetEnumValueByString(Of EditMenu)()
+                    Dim item As EditMenu = Tool.[Enum].GetEnumValueByString(Of EditMenu)(e.Command.Item.ToString)
 
                     Select Case item
                         ' These commands do not apply to special day events and are ignored.

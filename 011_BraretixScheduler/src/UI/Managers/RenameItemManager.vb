@@ -126,7 +126,7 @@ Namespace UI.Managers
             ''' </summary>
             Private Sub Initialization()
                 Manual = True
-                Form = New Forms.RenameItem()
+                Form = New Braretix.Scheduler.RenameItem()
                 ' This must come before AddHandlers, which subscribes to m_RenameTextBox.
                 RenameTextBox() = Form.TextBox1
                 AddHandlers()

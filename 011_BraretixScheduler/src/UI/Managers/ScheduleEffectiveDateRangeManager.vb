@@ -215,7 +215,7 @@ Namespace UI.Managers
                 End Try
                 ' Pink marks an invalid range. White restores the normal look once the range is
                 ' valid again.
-                Me.MonthView.Appearance.BackColor = IIf(validRange, Color.White, Color.Pink)
+                Me.MonthView.Appearance.BackColor = IIf(validRange, System.Drawing.Color.White, System.Drawing.Color.Pink)
                 If Not validRange Then
                     Me.Application.ShowMessage("Effective period error : " + GetErrorMessage(), False)
                 End If

@@ -217,17 +217,17 @@ Public Class ScheduleEffectivePeriodManager
         ' Only Schedule instances are adopted on selection; selecting any other object keeps the
         ' previous schedule. All the other listed changes reload the dates from the schedule.
         Select Case e.PropertyName
-            Case NameOf(SchedulerApplication.SelectedDataObject)
+            Case "SelectedDataObject"
                 If TypeOf e.NewPropertyValue Is Schedule Then
                     Me.Schedule = e.NewPropertyValue
                 End If
 
-            Case NameOf(SchedulerApplication.EventAgentKey),
+            Case "EventAgentKey",
                  NameOf(SchedulerApplication.ModifyEnum)
                 Me.UpdateDefaultValue()
 
 
-            Case NameOf(SchedulerApplication.Type)
+            Case "Type"
                 Me.UpdateDefaultValue()
 
             Case NameOf(SchedulerApplication.ControlType)

@@ -530,7 +530,7 @@ Namespace UI.Managers
         ''' change still completes.
         ''' </summary>
         Private Sub m_TableEventEditor_SelectedTabChanged(sender As Object, e As SelectedTabChangedEventArgs) Handles m_TableEventEditor.SelectedTabChanged
-            RaiseEvent PropertyChanged(Me, New Events.PropertyChangedArgs(Me, 1, 0, "ItemSelection"))
+            RaiseEvent PropertyChanged(Me, New Model.Events.PropertyChangedArgs(Me, 1, 0, "ItemSelection"))
 
             If e.Tab.Index = 0 Then
                 Try

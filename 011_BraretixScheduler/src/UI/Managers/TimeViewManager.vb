@@ -56,9 +56,9 @@ Namespace UI.Managers
             ' A holiday is added on the first day with transparent colours and no gradient, so it
             ' adds no visible colouring.
             Dim newHoliday As Holiday = Me.DayView.CalendarInfo.Holidays.Add(Me.GetFirstDayDate(), "Null")
-            newHoliday.Appearance.BackColor = Color.Transparent
-            newHoliday.Appearance.BorderColor = Color.Transparent
-            newHoliday.Appearance.BackColorDisabled = Color.Transparent
+            newHoliday.Appearance.BackColor = System.Drawing.Color.Transparent
+            newHoliday.Appearance.BorderColor = System.Drawing.Color.Transparent
+            newHoliday.Appearance.BackColorDisabled = System.Drawing.Color.Transparent
             newHoliday.Appearance.BackGradientStyle = Infragistics.Win.GradientStyle.None
             newHoliday.Appearance.TextHAlign = Infragistics.Win.HAlign.Left
         End Sub
