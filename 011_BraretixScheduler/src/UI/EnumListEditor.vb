@@ -184,11 +184,11 @@ Public Class EnumListEditor
         With CType(m_EditorForm.EditValue, EnumEditorList)
           .Clear()
           Dim tp As Type = f.SelectedItem
-          For Each ei As System.Enum In tp.GetSortedValues()
-            Dim da As Braretix.Scheduler.Model.Enums.DisplayNameAttribute = ei.GetDisplayNameAttribute()
+          For Each ei As System.Enum In Tool.[Enum].GetSortedValues(tp)
+            Dim da As Braretix.Scheduler.Model.Enums.DisplayNameAttribute = Tool.Attribute.GetDisplayNameAttribute(ei)
             ' Index is the member's own integer value. NumericValue comes from the attribute, so
             ' the two can differ.
-            Dim bi As EnumEditorItem = New EnumEditorItem(Convert.ToInt32(ei), da.Name, da.NumericValue, da.DisplayName)
+            Dim bi As EnumEditorItem = New EnumEditorItem(System.Convert.ToInt32(ei), da.Name, da.NumericValue, da.DisplayName)
             ' Only this attribute subtype carries a default flag. Other members keep Default
             ' False.
             If TypeOf da Is Braretix.Scheduler.Model.Enums.DefaultValueAttribute Then

@@ -125,9 +125,9 @@ Namespace UI.Managers
             value.Day = DayView.CalendarInfo.GetDay(sTime, True)
             ' An event that crosses midnight is added with its end clipped to BegainningOfDay(1)
             ' of its start. The original end is then put back on the appointment returned by Add.
-            If IsCrossingOverDays(value.StartDateTime, value.EndDateTime) Then
+            If Tool.[Date].IsCrossingOverDays(value.StartDateTime, value.EndDateTime) Then
                 Dim last = value.EndDateTime
-                value.EndDateTime = value.StartDateTime.BegainningOfDay(1)
+                value.EndDateTime = Tool.[Date].BegainningOfDay(value.StartDateTime, 1)
                 value = DirectCast(DayView.CalendarInfo.Appointments.Add(value), DCAppointment)
                 value.EndDateTime = last
 
