@@ -56,9 +56,9 @@ Namespace UI.Managers
             ' A holiday is added on the first day with transparent colours and no gradient, so it
             ' adds no visible colouring.
             Dim newHoliday As Holiday = Me.DayView.CalendarInfo.Holidays.Add(Me.GetFirstDayDate(), "Null")
-            newHoliday.Appearance.BackColor = Color.Transparent
-            newHoliday.Appearance.BorderColor = Color.Transparent
-            newHoliday.Appearance.BackColorDisabled = Color.Transparent
+            newHoliday.Appearance.BackColor = System.Drawing.Color.Transparent
+            newHoliday.Appearance.BorderColor = System.Drawing.Color.Transparent
+            newHoliday.Appearance.BackColorDisabled = System.Drawing.Color.Transparent
             newHoliday.Appearance.BackGradientStyle = Infragistics.Win.GradientStyle.None
             newHoliday.Appearance.TextHAlign = Infragistics.Win.HAlign.Left
         End Sub
@@ -125,9 +125,9 @@ Namespace UI.Managers
             value.Day = DayView.CalendarInfo.GetDay(sTime, True)
             ' An event that crosses midnight is added with its end clipped to BegainningOfDay(1)
             ' of its start. The original end is then put back on the appointment returned by Add.
-            If IsCrossingOverDays(value.StartDateTime, value.EndDateTime) Then
+            If Tool.[Date].IsCrossingOverDays(value.StartDateTime, value.EndDateTime) Then
                 Dim last = value.EndDateTime
-                value.EndDateTime = value.StartDateTime.BegainningOfDay(1)
+                value.EndDateTime = Tool.[Date].BegainningOfDay(value.StartDateTime, 1)
                 value = DirectCast(DayView.CalendarInfo.Appointments.Add(value), DCAppointment)
                 value.EndDateTime = last
 
