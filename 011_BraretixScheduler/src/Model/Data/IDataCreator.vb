@@ -91,6 +91,21 @@ Namespace Model.Data
         ''' </summary>
         Sub SetResourceReferences(ByVal list As List(Of Braretix.Gpl.Model.Configuration.ResourceUsageInfo))
 
+        ''' <summary>
+        ''' Creates the platform's counterpart of T with the constructor taking args.
+        ''' </summary>
+        ''' <summary>
+        ''' Gets the object dimensions of the device.
+        ''' </summary>
+        ReadOnly Property SchedulerDimension() As SchedulerDimension
+
+        ''' <summary>
+        ''' Gets or sets the device.
+        ''' </summary>
+        Property Device() As IDevice
+
+        Function GetObjectInstance(Of T)(ByVal ParamArray args() As Object) As T
+
     End Interface
 
 End Namespace

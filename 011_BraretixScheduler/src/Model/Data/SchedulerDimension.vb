@@ -264,6 +264,14 @@ Public MustInherit Class SchedulerDimension
     End Function
 
     '********************************************************************************
+    ' Method Name : GetScheduleNameOffset
+    '********************************************************************************
+    Public Function GetScheduleNameOffset() As Integer
+        ' Equals the base schedule length, so the name follows the special days.
+        Return 391 + MaxNumberOfScheduleSpecialDays * 65
+    End Function
+
+    '********************************************************************************
     ' Method Name : GetCrc32Length
     '********************************************************************************
     Public Function GetCrc32Length() As Integer
@@ -289,6 +297,21 @@ Public MustInherit Class SchedulerDimension
     End Sub
 
     Protected MustOverride Sub LoadDeviceTemplate(value As DeviceTemplate)
+
+    ''' <summary>
+    ''' Limits of the LON and BACnet devices: the template's schedule and calendar components give
+    ''' the counts (5 each when absent); 6 special days and 6 calendar entries per object.
+    ''' </summary>
+    Protected Sub LoadEventLimits(value As DeviceTemplate)
+        Dim schedules = TryCast(If(value Is Nothing, Nothing, value.GetComponent(GetType(ScheduleComponent))), ScheduleComponent)
+        Dim calendars = TryCast(If(value Is Nothing, Nothing, value.GetComponent(GetType(CalendarComponent))), CalendarComponent)
+        MaxNumberOfSchedules = If(schedules Is Nothing OrElse schedules.NumberOfEvents = 0, 5, schedules.NumberOfEvents)
+        MaxNumberOfCalendars = If(calendars Is Nothing OrElse calendars.NumberOfEvents = 0, 5, calendars.NumberOfEvents)
+        MaxNumberOfScheduleSpecialDays = 6
+        MaxNumberOfCalendarEntries = 6
+        MaxLimitNumberOfScheduleSpecialDays = 6
+        MaxLimitNumberOfCalendarEntries = 6
+    End Sub
 
 End Class
 
