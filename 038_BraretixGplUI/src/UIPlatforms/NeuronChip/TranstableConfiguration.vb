@@ -28,8 +28,8 @@ Namespace UIPlatforms.NeuronChip
         ''' it.
         ''' </summary>
         Private m_Resource As NeuronChipHardwareInput
-        Private m_Inputs As List(Of ValueEditor) = New List(Of ValueEditor)
-        Private m_Final As List(Of ValueEditor) = New List(Of ValueEditor)
+        Private m_Inputs As List(Of Braretix.Network.Win.Lon.ValueEditor) = New List(Of Braretix.Network.Win.Lon.ValueEditor)
+        Private m_Final As List(Of Braretix.Network.Win.Lon.ValueEditor) = New List(Of Braretix.Network.Win.Lon.ValueEditor)
 
 #End Region
 
@@ -118,7 +118,7 @@ Namespace UIPlatforms.NeuronChip
             Next
         End Sub
 
-        Private Sub SetRangesForEditor(ByVal editor As ValueEditor, scaling As Double, format As String, minValue As Integer, maxValue As Integer)
+        Private Sub SetRangesForEditor(ByVal editor As Braretix.Network.Win.Lon.ValueEditor, scaling As Double, format As String, minValue As Integer, maxValue As Integer)
             editor.NumericScaling = scaling
             editor.NumericFormat = format
             editor.MinimumValue = minValue
