@@ -38,9 +38,16 @@ Public MustInherit Class DisplayableObject
   End Property
   Public Overridable ReadOnly Property Image As Image Implements IDisplayableObject.Image
     Get
-      Return Nothing
+      Return InternalGetImage()
     End Get
   End Property
+
+  ''' <summary>
+  ''' The image behind Image; an object without one returns Nothing.
+  ''' </summary>
+  Protected Overridable Function InternalGetImage() As Image
+    Return Nothing
+  End Function
 
   Public Overridable Property AllowRename As Boolean Implements IDisplayableObject.AllowRename
     Get

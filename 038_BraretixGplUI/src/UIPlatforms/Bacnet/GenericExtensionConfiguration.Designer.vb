@@ -1,7 +1,7 @@
 Namespace UIPlatforms.Bacnet
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
 Partial Class GenericExtensionConfiguration
-    Inherits Braretix.Gpl.UI.UIPlatforms.BacnetResourceConfiguration
+    Inherits Braretix.Gpl.UI.UIPlatforms.Bacnet.BacnetResourceConfiguration
 
     'Form overrides dispose to clean up the component list.
     <System.Diagnostics.DebuggerNonUserCode()> _

@@ -58,11 +58,11 @@ Public Class LookupTableConfiguration
         End Set
     End Property
 
-    Public Property Application() As Model.GplApplication
+    Public Property Application() As GplApplication
         Get
             Return Me.m_Application
         End Get
-        Set(ByVal Value As Model.GplApplication)
+        Set(ByVal Value As GplApplication)
             Me.m_Application = Value
         End Set
     End Property

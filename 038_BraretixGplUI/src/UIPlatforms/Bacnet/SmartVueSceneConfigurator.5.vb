@@ -39,23 +39,23 @@ Namespace UIPlatforms.Bacnet
             InitializeAllScenesView(e.NewSelections(0).Key)
 
           ' Scene section scene selected
-          Case TypeOf e.NewSelections(0).Tag Is Common.SmartVueScene
+          Case TypeOf e.NewSelections(0).Tag Is Model.Configuration.Common.SmartVueScene
             InitializeSceneView(e.NewSelections(0).Tag)
 
           ' Register section register selected
-          Case TypeOf e.NewSelections(0).Tag Is Common.SmartVueRegister
+          Case TypeOf e.NewSelections(0).Tag Is Model.Configuration.Common.SmartVueRegister
             InitializeRegisterView(e.NewSelections(0).Tag)
 
           ' Enumeration section enumeration selected
-          Case TypeOf e.NewSelections(0).Tag Is Common.SmartVueEnumeration
+          Case TypeOf e.NewSelections(0).Tag Is Model.Configuration.Common.SmartVueEnumeration
             InitializeEnumerationView(e.NewSelections(0).Tag)
 
           ' Condition section condition selected
-          Case TypeOf e.NewSelections(0).Tag Is Common.SmartVueCondition
+          Case TypeOf e.NewSelections(0).Tag Is Model.Configuration.Common.SmartVueCondition
             InitializeConditionView(e.NewSelections(0).Tag)
 
           ' Template section template selected
-          Case TypeOf e.NewSelections(0).Tag Is Common.SmartVueTemplate
+          Case TypeOf e.NewSelections(0).Tag Is Model.Configuration.Common.SmartVueTemplate
             InitializeTemplateView(e.NewSelections(0).Tag)
 
           ' Shared resources per module selected on module info nodes
@@ -124,7 +124,7 @@ Namespace UIPlatforms.Bacnet
     ''' <param name="parentNode">UltraTreeNode</param>
     ''' <param name="selectNode">Boolean</param>
     ''' <param name="invokeBeginEdit">Boolean</param>
-    Private Sub AddItemIntoView(ByVal smartVueObject As Common.ISmartVueEntity, ByVal parentNode As IG.UltraTreeNode, ByVal index As Integer, ByVal selectNode As Boolean, ByVal invokeBeginEdit As Boolean)
+    Private Sub AddItemIntoView(ByVal smartVueObject As Model.Configuration.Common.ISmartVueEntity, ByVal parentNode As IG.UltraTreeNode, ByVal index As Integer, ByVal selectNode As Boolean, ByVal invokeBeginEdit As Boolean)
 
       Dim newNode As IG.UltraTreeNode
 
@@ -182,39 +182,39 @@ Namespace UIPlatforms.Bacnet
     ''' Root scenes get their image from their section. Submenu and enumeration child scenes share
     ''' the SubMenu image. An unmatched type returns the default NodeImage value.
     ''' </summary>
-    Private Function GetNodeImage(smartVueObject As Common.ISmartVueEntity) As NodeImage
+    Private Function GetNodeImage(smartVueObject As Model.Configuration.Common.ISmartVueEntity) As NodeImage
       Dim image As NodeImage
 
       Select Case True
 
-        Case TypeOf smartVueObject Is Common.SmartVueScene
-          If CType(smartVueObject, Common.SmartVueScene).ParentScene Is Nothing Then
-            Select Case CType(smartVueObject, Common.SmartVueScene).Section
-              Case Common.SmartVueSceneSection.MainRollingScene
+        Case TypeOf smartVueObject Is Model.Configuration.Common.SmartVueScene
+          If CType(smartVueObject, Model.Configuration.Common.SmartVueScene).ParentScene Is Nothing Then
+            Select Case CType(smartVueObject, Model.Configuration.Common.SmartVueScene).Section
+              Case Model.Configuration.Common.SmartVueSceneSection.MainRollingScene
                 image = NodeImage.MainRolling
-              Case Common.SmartVueSceneSection.QuikEditScene
+              Case Model.Configuration.Common.SmartVueSceneSection.QuikEditScene
                 image = NodeImage.QuikEdit
-              Case Common.SmartVueSceneSection.MenuScene
+              Case Model.Configuration.Common.SmartVueSceneSection.MenuScene
                 image = NodeImage.Menu
-              Case Common.SmartVueSceneSection.AdvancedMenuScene
+              Case Model.Configuration.Common.SmartVueSceneSection.AdvancedMenuScene
                 image = NodeImage.AdvancedMenu
             End Select
           Else
-            If CType(smartVueObject, Common.SmartVueScene).SceneType = Common.SmartVueSceneType.Submenu OrElse
-               CType(smartVueObject, Common.SmartVueScene).SceneType = Common.SmartVueSceneType.Enumeration Then
+            If CType(smartVueObject, Model.Configuration.Common.SmartVueScene).SceneType = Model.Configuration.Common.SmartVueSceneType.Submenu OrElse
+               CType(smartVueObject, Model.Configuration.Common.SmartVueScene).SceneType = Model.Configuration.Common.SmartVueSceneType.Enumeration Then
               image = NodeImage.SubMenu
             Else
               image = NodeImage.Scene
             End If
           End If
 
-        Case TypeOf smartVueObject Is Common.SmartVueRegister
+        Case TypeOf smartVueObject Is Model.Configuration.Common.SmartVueRegister
           image = NodeImage.Register
 
-        Case TypeOf smartVueObject Is Common.SmartVueEnumeration
+        Case TypeOf smartVueObject Is Model.Configuration.Common.SmartVueEnumeration
           image = NodeImage.Enumeration
 
-        Case TypeOf smartVueObject Is Common.SmartVueCondition
+        Case TypeOf smartVueObject Is Model.Configuration.Common.SmartVueCondition
           image = NodeImage.Condition
 
       End Select
@@ -226,7 +226,7 @@ Namespace UIPlatforms.Bacnet
     ''' Remove one structure item from the view
     ''' </summary>
     ''' <param name="smartVueObject">Any object inherited by common.ModuleInfoObjectBase</param>
-    Private Sub RemoveItemFromView(ByVal smartVueObject As Common.ISmartVueEntity)
+    Private Sub RemoveItemFromView(ByVal smartVueObject As Model.Configuration.Common.ISmartVueEntity)
 
       Dim oldNode As IG.UltraTreeNode
 
@@ -243,8 +243,8 @@ Namespace UIPlatforms.Bacnet
     ''' Return the node associated to the object
     ''' </summary>
     ''' <param name="fromNode">IG.UltraTreeNode: node to search (nothing for all)</param>
-    ''' <param name="smartVueObject">Common.ISmartVueEntity: object to search for</param>
-    Private Function GetAssociatedTreeNode(ByVal fromNode As IG.UltraTreeNode, ByVal smartVueObject As Common.ISmartVueEntity) As IG.UltraTreeNode
+    ''' <param name="smartVueObject">Model.Configuration.Common.ISmartVueEntity: object to search for</param>
+    Private Function GetAssociatedTreeNode(ByVal fromNode As IG.UltraTreeNode, ByVal smartVueObject As Model.Configuration.Common.ISmartVueEntity) As IG.UltraTreeNode
       Dim children As IG.TreeNodesCollection
 
       ' for subnodes
@@ -276,8 +276,8 @@ Namespace UIPlatforms.Bacnet
     ''' <param name="sort">Infragistics.Win.UltraWinTree.SortType: order for sort</param>
     Private Sub SortTreeNodeCollection(ByVal node As IG.UltraTreeNode, ByVal sort As IG.SortType)
 
-      If TypeOf node.Tag Is Common.ISmartVueEntity AndAlso
-         Not TypeOf node.Tag Is Common.SmartVueScene Then
+      If TypeOf node.Tag Is Model.Configuration.Common.ISmartVueEntity AndAlso
+         Not TypeOf node.Tag Is Model.Configuration.Common.SmartVueScene Then
         utwMenu.BeginUpdate()
         node.ParentNodesCollection.Override.Sort = sort
         utwMenu.RefreshSort(node.ParentNodesCollection)
@@ -314,7 +314,7 @@ Namespace UIPlatforms.Bacnet
     End Sub
 
     Private Sub utwMenu_DragOver(sender As Object, e As DragEventArgs) Handles utwMenu.DragOver
-      If Not e.Data.GetDataPresent(GetType(IG.UltraTreeNode)) OrElse Not TypeOf CType(e.Data.GetData(GetType(IG.UltraTreeNode)), IG.UltraTreeNode).Tag Is Common.SmartVueScene Then
+      If Not e.Data.GetDataPresent(GetType(IG.UltraTreeNode)) OrElse Not TypeOf CType(e.Data.GetData(GetType(IG.UltraTreeNode)), IG.UltraTreeNode).Tag Is Model.Configuration.Common.SmartVueScene Then
         e.Effect = DragDropEffects.None
         m_DrawFilter.ClearDropHighlight()
       Else
@@ -327,12 +327,12 @@ Namespace UIPlatforms.Bacnet
         ' Drop targets must be non-root scenes whose parent is not an enumeration, the same rule
         ' IsObjectValidForMove applies to the dragged scene.
         If targetNode Is Nothing OrElse
-           Not TypeOf targetNode.Tag Is Common.SmartVueScene OrElse
-           CType(targetNode.Tag, Common.SmartVueScene).ParentScene Is Nothing OrElse
-           (Not CType(targetNode.Tag, Common.SmartVueScene).ParentScene Is Nothing AndAlso CType(targetNode.Tag, Common.SmartVueScene).ParentScene.SceneType = Common.SmartVueSceneType.Enumeration) Then
+           Not TypeOf targetNode.Tag Is Model.Configuration.Common.SmartVueScene OrElse
+           CType(targetNode.Tag, Model.Configuration.Common.SmartVueScene).ParentScene Is Nothing OrElse
+           (Not CType(targetNode.Tag, Model.Configuration.Common.SmartVueScene).ParentScene Is Nothing AndAlso CType(targetNode.Tag, Model.Configuration.Common.SmartVueScene).ParentScene.SceneType = Model.Configuration.Common.SmartVueSceneType.Enumeration) Then
           e.Effect = DragDropEffects.None
           m_DrawFilter.ClearDropHighlight()
-        ElseIf CType(CType(e.Data.GetData(GetType(IG.UltraTreeNode)), IG.UltraTreeNode).Tag, Common.SmartVueScene).Section = CType(targetNode.Tag, Common.SmartVueScene).Section AndAlso
+        ElseIf CType(CType(e.Data.GetData(GetType(IG.UltraTreeNode)), IG.UltraTreeNode).Tag, Model.Configuration.Common.SmartVueScene).Section = CType(targetNode.Tag, Model.Configuration.Common.SmartVueScene).Section AndAlso
                Not IsAnyParentSelected(targetNode) Then
           e.Effect = DragDropEffects.Move
           m_DrawFilter.SetDropHighlightNode(targetNode, p)
@@ -345,18 +345,18 @@ Namespace UIPlatforms.Bacnet
 
     Private Sub utwMenu_DragDrop(sender As Object, e As DragEventArgs) Handles utwMenu.DragDrop
       If (e.Effect And DragDropEffects.Move) = DragDropEffects.Move Then
-        Dim draggedScene As Common.SmartVueScene
+        Dim draggedScene As Model.Configuration.Common.SmartVueScene
 
         ' The dragged scene comes from the selection, not the drag data. The two match because
         ' dragging starts only with one selected node.
-        draggedScene = CType(utwMenu.SelectedNodes(0).Tag, Common.SmartVueScene)
+        draggedScene = CType(utwMenu.SelectedNodes(0).Tag, Model.Configuration.Common.SmartVueScene)
 
         If Not draggedScene Is Nothing AndAlso
            Not m_DrawFilter.DropHightLightNode Is Nothing AndAlso
            Not m_DrawFilter.DropHightLightNode Is utwMenu.SelectedNodes(0) Then
 
-          Dim targetScene As Common.SmartVueScene
-          targetScene = CType(m_DrawFilter.DropHightLightNode.Tag, Common.SmartVueScene)
+          Dim targetScene As Model.Configuration.Common.SmartVueScene
+          targetScene = CType(m_DrawFilter.DropHightLightNode.Tag, Model.Configuration.Common.SmartVueScene)
 
           utwMenu.BeginUpdate()
           ' Remove and Insert raise SceneRemoved and SceneAdded, which rebuild the node. With this
@@ -394,10 +394,10 @@ Namespace UIPlatforms.Bacnet
     End Sub
 
     Private Function IsObjectValidForMove(obj As Object) As Boolean
-      If TypeOf obj Is Common.SmartVueScene Then
-        Return TypeOf obj Is Common.SmartVueScene AndAlso
-               Not CType(obj, Common.SmartVueScene).ParentScene Is Nothing AndAlso
-               CType(obj, Common.SmartVueScene).ParentScene.SceneType <> Common.SmartVueSceneType.Enumeration
+      If TypeOf obj Is Model.Configuration.Common.SmartVueScene Then
+        Return TypeOf obj Is Model.Configuration.Common.SmartVueScene AndAlso
+               Not CType(obj, Model.Configuration.Common.SmartVueScene).ParentScene Is Nothing AndAlso
+               CType(obj, Model.Configuration.Common.SmartVueScene).ParentScene.SceneType <> Model.Configuration.Common.SmartVueSceneType.Enumeration
       Else
         Return False
       End If
@@ -414,11 +414,11 @@ Namespace UIPlatforms.Bacnet
     ''' half the node.
     ''' </summary>
     Private Sub m_DrawFilter_QueryStateAllowedForNode(sender As Object, e As TreeViewDrawFilter.QueryStateAllowedForNodeEventArgs) Handles m_DrawFilter.QueryStateAllowedForNode
-      If TypeOf e.Node.Tag Is Common.SmartVueScene AndAlso _
-         (CType(e.Node.Tag, Common.SmartVueScene).ParentScene Is Nothing OrElse
-         CType(e.Node.Tag, Common.SmartVueScene).SceneType = Common.SmartVueSceneType.Submenu) Then
+      If TypeOf e.Node.Tag Is Model.Configuration.Common.SmartVueScene AndAlso _
+         (CType(e.Node.Tag, Model.Configuration.Common.SmartVueScene).ParentScene Is Nothing OrElse
+         CType(e.Node.Tag, Model.Configuration.Common.SmartVueScene).SceneType = Model.Configuration.Common.SmartVueSceneType.Submenu) Then
         m_DrawFilter.EdgeSensitivity = utwMenu.SelectedNodes(0).Bounds.Height / 3
-        e.StatesAllowed = IIf(CType(e.Node.Tag, Common.SmartVueScene).ParentScene Is Nothing, DropLinePosition.OnNode, DropLinePosition.All)
+        e.StatesAllowed = IIf(CType(e.Node.Tag, Model.Configuration.Common.SmartVueScene).ParentScene Is Nothing, DropLinePosition.OnNode, DropLinePosition.All)
       Else
         e.StatesAllowed = DropLinePosition.AboveNode Or DropLinePosition.BelowNode
         m_DrawFilter.EdgeSensitivity = utwMenu.SelectedNodes(0).Bounds.Height / 2
@@ -451,26 +451,26 @@ Namespace UIPlatforms.Bacnet
     ''' The scene is placed at its index in the parent's ChildrenScenes, so the tree mirrors the
     ''' model order. A parent scene is required.
     ''' </summary>
-    Private Sub SceneManager_SceneAdded(ByVal sender As Object, ByVal e As Common.SmartVueSceneEventArgs) Handles m_SceneManager.SceneAdded
+    Private Sub SceneManager_SceneAdded(ByVal sender As Object, ByVal e As Model.Configuration.Common.SmartVueSceneEventArgs) Handles m_SceneManager.SceneAdded
       AddSceneBranch(e.Scene, GetAssociatedTreeNode(Nothing, e.Scene.ParentScene), e.Scene.ParentScene.ChildrenScenes.IndexOf(e.Scene), m_SelectAddedTreeNode, m_InvokeBeginEdit)
     End Sub
 
-    Private Sub SceneManager_SceneRemoved(ByVal sender As Object, ByVal e As Common.SmartVueSceneEventArgs) Handles m_SceneManager.SceneRemoved
+    Private Sub SceneManager_SceneRemoved(ByVal sender As Object, ByVal e As Model.Configuration.Common.SmartVueSceneEventArgs) Handles m_SceneManager.SceneRemoved
       ' Handlers are detached before the node goes, while the scene is still reachable.
       RemoveSceneHandlers(e.Scene)
       RemoveItemFromView(e.Scene)
     End Sub
 
-    Private Sub SceneManager_RegisterAdded(ByVal sender As Object, ByVal e As Common.SmartVueRegisterEventArgs) Handles m_SceneManager.RegisterAdded
+    Private Sub SceneManager_RegisterAdded(ByVal sender As Object, ByVal e As Model.Configuration.Common.SmartVueRegisterEventArgs) Handles m_SceneManager.RegisterAdded
 
       ' Handlers are attached only for non-default registers. RegisterRemoved detaches exactly the
       ' same set under the same tests, so the two must change together.
       If Not e.Register.IsDefaultRegister Then
-        If TypeOf e.Register Is Common.SmartVueEnumRegister Then
-          AddHandler CType(e.Register, Common.SmartVueEnumRegister).EnumerationValue.ValueChanged, AddressOf SmartVueEnumRegisterValueChanged
-          If CType(e.Register, Common.SmartVueEnumRegister).IsIconRegister Then
-            AddHandler CType(e.Register, Common.SmartVueEnumRegister).StartBaseIcon.ValueChanged, AddressOf SmartVueIconRegisterChanged
-            AddHandler CType(e.Register, Common.SmartVueEnumRegister).Offset.ValueChanged, AddressOf SmartVueIconRegisterChanged
+        If TypeOf e.Register Is Model.Configuration.Common.SmartVueEnumRegister Then
+          AddHandler CType(e.Register, Model.Configuration.Common.SmartVueEnumRegister).EnumerationValue.ValueChanged, AddressOf SmartVueEnumRegisterValueChanged
+          If CType(e.Register, Model.Configuration.Common.SmartVueEnumRegister).IsIconRegister Then
+            AddHandler CType(e.Register, Model.Configuration.Common.SmartVueEnumRegister).StartBaseIcon.ValueChanged, AddressOf SmartVueIconRegisterChanged
+            AddHandler CType(e.Register, Model.Configuration.Common.SmartVueEnumRegister).Offset.ValueChanged, AddressOf SmartVueIconRegisterChanged
           End If
         End If
 
@@ -486,20 +486,20 @@ Namespace UIPlatforms.Bacnet
       Dim parentNode As IG.UltraTreeNode
 
       ' Add the new register to the subnode of its section
-      parentNode = CType(IIf(e.Register.Section = Common.SmartVueRegisterSection.ConfigurationRegister,
+      parentNode = CType(IIf(e.Register.Section = Model.Configuration.Common.SmartVueRegisterSection.ConfigurationRegister,
                   utwMenu.Nodes.Item("Registers").Nodes.Item("StandardRegisters"),
                   utwMenu.Nodes.Item("Registers").Nodes.Item("SharedRegisters")), IG.UltraTreeNode)
 
       AddItemIntoView(e.Register, parentNode, -1, m_SelectAddedTreeNode, m_InvokeBeginEdit)
     End Sub
 
-    Private Sub SceneManager_RegisterRemoved(ByVal sender As Object, ByVal e As Common.SmartVueRegisterEventArgs) Handles m_SceneManager.RegisterRemoved
+    Private Sub SceneManager_RegisterRemoved(ByVal sender As Object, ByVal e As Model.Configuration.Common.SmartVueRegisterEventArgs) Handles m_SceneManager.RegisterRemoved
       If Not e.Register.IsDefaultRegister Then
-        If TypeOf e.Register Is Common.SmartVueEnumRegister Then
-          RemoveHandler CType(e.Register, Common.SmartVueEnumRegister).EnumerationValue.ValueChanged, AddressOf SmartVueEnumRegisterValueChanged
-          If CType(e.Register, Common.SmartVueEnumRegister).IsIconRegister Then
-            RemoveHandler CType(e.Register, Common.SmartVueEnumRegister).StartBaseIcon.ValueChanged, AddressOf SmartVueIconRegisterChanged
-            RemoveHandler CType(e.Register, Common.SmartVueEnumRegister).Offset.ValueChanged, AddressOf SmartVueIconRegisterChanged
+        If TypeOf e.Register Is Model.Configuration.Common.SmartVueEnumRegister Then
+          RemoveHandler CType(e.Register, Model.Configuration.Common.SmartVueEnumRegister).EnumerationValue.ValueChanged, AddressOf SmartVueEnumRegisterValueChanged
+          If CType(e.Register, Model.Configuration.Common.SmartVueEnumRegister).IsIconRegister Then
+            RemoveHandler CType(e.Register, Model.Configuration.Common.SmartVueEnumRegister).StartBaseIcon.ValueChanged, AddressOf SmartVueIconRegisterChanged
+            RemoveHandler CType(e.Register, Model.Configuration.Common.SmartVueEnumRegister).Offset.ValueChanged, AddressOf SmartVueIconRegisterChanged
           End If
         End If
 
@@ -517,24 +517,24 @@ Namespace UIPlatforms.Bacnet
       Me.RemoveItemFromView(e.Register)
     End Sub
 
-    Private Sub SceneManager_EnumerationAdded(ByVal sender As Object, ByVal e As Common.SmartVueEnumerationEventArgs) Handles m_SceneManager.EnumerationAdded
+    Private Sub SceneManager_EnumerationAdded(ByVal sender As Object, ByVal e As Model.Configuration.Common.SmartVueEnumerationEventArgs) Handles m_SceneManager.EnumerationAdded
       AddHandler e.Enumeration.StartBase.ValueChanged, AddressOf SmartVueEnumerationBaseValueChanged
       ' The new enumeration goes under the currently selected node, so a node must be selected
       ' when the model raises this event.
       AddItemIntoView(e.Enumeration, utwMenu.SelectedNodes(0), -1, m_SelectAddedTreeNode, m_InvokeBeginEdit)
     End Sub
 
-    Private Sub SceneManager_EnumerationRemoved(ByVal sender As Object, ByVal e As Common.SmartVueEnumerationEventArgs) Handles m_SceneManager.EnumerationRemoved
+    Private Sub SceneManager_EnumerationRemoved(ByVal sender As Object, ByVal e As Model.Configuration.Common.SmartVueEnumerationEventArgs) Handles m_SceneManager.EnumerationRemoved
       RemoveHandler e.Enumeration.StartBase.ValueChanged, AddressOf SmartVueEnumerationBaseValueChanged
       RemoveItemFromView(e.Enumeration)
     End Sub
 
-    Private Sub SceneManager_ConditionAdded(ByVal sender As Object, ByVal e As Common.SmartVueConditionEventArgs) Handles m_SceneManager.ConditionAdded
+    Private Sub SceneManager_ConditionAdded(ByVal sender As Object, ByVal e As Model.Configuration.Common.SmartVueConditionEventArgs) Handles m_SceneManager.ConditionAdded
       ' Like enumerations, a condition is added under the currently selected node, which must
       ' exist.
       AddItemIntoView(e.Condition, utwMenu.SelectedNodes(0), -1, m_SelectAddedTreeNode, m_InvokeBeginEdit)
     End Sub
-    Private Sub SceneManager_ConditionRemoved(ByVal sender As Object, ByVal e As Common.SmartVueConditionEventArgs) Handles m_SceneManager.ConditionRemoved
+    Private Sub SceneManager_ConditionRemoved(ByVal sender As Object, ByVal e As Model.Configuration.Common.SmartVueConditionEventArgs) Handles m_SceneManager.ConditionRemoved
       RemoveItemFromView(e.Condition)
     End Sub
 
@@ -544,15 +544,15 @@ Namespace UIPlatforms.Bacnet
     Private Sub SmartVueTextSectionValueChanged(ByVal sender As Object, ByVal e As [Shared].Properties.PropertyValueChangedEventArgs)
       ' The new value of the property is taken as the value holder that decides which editors are
       ' enabled.
-      SmartVueTextSectionValueChanged(CType(e.NewValue, Common.ISmartVueValueHolder))
+      SmartVueTextSectionValueChanged(CType(e.NewValue, Model.Configuration.Common.ISmartVueValueHolder))
     End Sub
 
     ''' <summary>
     ''' All five text editors are enabled together, and only when the value source is TextValue.
     ''' </summary>
-    Private Sub SmartVueTextSectionValueChanged(ByVal value As Common.ISmartVueValueHolder)
+    Private Sub SmartVueTextSectionValueChanged(ByVal value As Model.Configuration.Common.ISmartVueValueHolder)
       'Disable edition for the other text properties editors
-      Dim isCurrentValueSelected As Boolean = value.ValueSelect = Common.SmartVueValueSelect.TextValue
+      Dim isCurrentValueSelected As Boolean = value.ValueSelect = Model.Configuration.Common.SmartVueValueSelect.TextValue
 
       tpeSceneText.Enabled = isCurrentValueSelected
       tpePasswordSceneText.Enabled = isCurrentValueSelected

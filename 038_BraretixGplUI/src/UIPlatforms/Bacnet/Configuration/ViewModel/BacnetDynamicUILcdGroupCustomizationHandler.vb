@@ -49,6 +49,22 @@ Namespace UIPlatforms.Bacnet.Configuration.ViewModel
 
 #Region "Properties"
 
+        ''' <summary>
+        ''' Only group controls are customized; property editors are left as created.
+        ''' </summary>
+        Public Overrides ReadOnly Property CustomizesPropertyEditors As Boolean
+            Get
+                Return False
+            End Get
+        End Property
+
+        Public Overrides Function CanCustomizePropertyEditor(ByVal prop As ObjectProperty, ByVal editor As PropertyEditor) As Boolean
+            Return False
+        End Function
+
+        Public Overrides Sub CustomizePropertyEditor(ByVal prop As ObjectProperty, ByVal editor As PropertyEditor)
+        End Sub
+
         Public Overrides ReadOnly Property CustomizesGroupControl() As Boolean
             Get
                 Return True

@@ -32,6 +32,17 @@ Public Class BacnetDynamicUIWirelessModuleCustomizationHandler
         End Get
     End Property
 
+    ''' <summary>
+    ''' The ModuleType editor is created whole in CreatePropertyEditor; created editors are left as
+    ''' they are.
+    ''' </summary>
+    Public Overrides Function CanCustomizePropertyEditor(ByVal prop As ObjectProperty, ByVal editor As PropertyEditor) As Boolean
+        Return False
+    End Function
+
+    Public Overrides Sub CustomizePropertyEditor(ByVal prop As ObjectProperty, ByVal editor As PropertyEditor)
+    End Sub
+
     Public Overrides Function CanCreatePropertyEditor(ByVal prop As ObjectProperty, ByVal e As EditorCreatingEventArgs) As Boolean
         Dim resource As BacnetWirelessModuleResourceViewModel = TryCast(prop.Owner, BacnetWirelessModuleResourceViewModel)
         ' Only the ModuleType property gets the custom editor. Every other property keeps its
