@@ -193,7 +193,7 @@ Partial Class BacnetMultiSensorConfiguration
         Me.BacnetUnitPropertyEditor2.PropertyName = "Object unit:"
         Me.BacnetUnitPropertyEditor2.Size = New System.Drawing.Size(374, 25)
         Me.BacnetUnitPropertyEditor2.TabIndex = 11
-        Me.BacnetUnitPropertyEditor2.UnitsDisplayMode = Braretix.Gpl.UI.UnitNameModeDisplay.ShortName
+        Me.BacnetUnitPropertyEditor2.UnitsDisplayMode = Braretix.Gpl.UI.UIPlatforms.Bacnet.UnitNameModeDisplay.ShortName
         '
         'NumericPropertyEditor10
         '
@@ -268,7 +268,7 @@ Partial Class BacnetMultiSensorConfiguration
         Me.BacnetUnitPropertyEditor1.PropertyName = "Object unit:"
         Me.BacnetUnitPropertyEditor1.Size = New System.Drawing.Size(374, 25)
         Me.BacnetUnitPropertyEditor1.TabIndex = 11
-        Me.BacnetUnitPropertyEditor1.UnitsDisplayMode = Braretix.Gpl.UI.UnitNameModeDisplay.ShortName
+        Me.BacnetUnitPropertyEditor1.UnitsDisplayMode = Braretix.Gpl.UI.UIPlatforms.Bacnet.UnitNameModeDisplay.ShortName
         '
         'NumericPropertyEditor4
         '
@@ -355,7 +355,7 @@ Partial Class BacnetMultiSensorConfiguration
         Me.BacnetUnitPropertyEditor3.PropertyName = "Object unit:"
         Me.BacnetUnitPropertyEditor3.Size = New System.Drawing.Size(374, 25)
         Me.BacnetUnitPropertyEditor3.TabIndex = 11
-        Me.BacnetUnitPropertyEditor3.UnitsDisplayMode = Braretix.Gpl.UI.UnitNameModeDisplay.ShortName
+        Me.BacnetUnitPropertyEditor3.UnitsDisplayMode = Braretix.Gpl.UI.UIPlatforms.Bacnet.UnitNameModeDisplay.ShortName
         '
         'NumericPropertyEditor7
         '

@@ -288,7 +288,7 @@ Public Partial Class BacnetUnitPropertyEditor
                     groupNode.Nodes.Add(currentUnitNode)
 
                     Select Case m_UnitsDisplayMode
-                        Case UnitNameModeDisplay.LongName
+                        Case UnitNameModeDisplay.FullName
                             currentUnitNode.Text = DirectCast(currentUnitNode.Tag, Unit).Name
                         Case UnitNameModeDisplay.ShortName
                             currentUnitNode.Text = DirectCast(currentUnitNode.Tag, Unit).ShortName
@@ -421,7 +421,7 @@ Public Partial Class BacnetUnitPropertyEditor
             Dim currentNode As UltraTreeNode = nodeEnumerator.Current
             If TypeOf currentNode.Tag Is Unit Then
                 Select Case m_UnitsDisplayMode
-                    Case UnitNameModeDisplay.LongName
+                    Case UnitNameModeDisplay.FullName
                         currentNode.Text = DirectCast(currentNode.Tag, Unit).Name
                     Case UnitNameModeDisplay.ShortName
                         currentNode.Text = DirectCast(currentNode.Tag, Unit).ShortName
@@ -432,7 +432,7 @@ Public Partial Class BacnetUnitPropertyEditor
     End Sub
 
     Private Sub UpdateTextEditorName()
-        If UnitsDisplayMode = UnitNameModeDisplay.LongName Then
+        If UnitsDisplayMode = UnitNameModeDisplay.FullName Then
             ' The editor holds no value of its own; the unit name is shown through NullText.
             m_UltraComboEditor.NullText = m_SelectedUnit.Name
         ElseIf UnitsDisplayMode = UnitNameModeDisplay.ShortName Then

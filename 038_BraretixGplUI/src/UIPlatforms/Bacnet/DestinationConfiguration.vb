@@ -57,8 +57,8 @@ Public Class DestinationConfiguration
         rcRecipient.Application = Me.m_Application
 
         ' Only the time of day is used; today's date just makes a valid DateTime.
-        startDateTimePicker.DateTime = New DateTime(DateTime.Now.Year, DateTime.Now.Month, DateTime.Now.Day, CInt(m_Destination.FromTime.Hour.Value), CInt(m_Destination.FromTime.Minute.Value), CInt(m_Destination.FromTime.Second.Value))
-        endDateTimePicker.DateTime = New DateTime(DateTime.Now.Year, DateTime.Now.Month, DateTime.Now.Day, CInt(m_Destination.ToTime.Hour.Value), CInt(m_Destination.ToTime.Minute.Value), CInt(m_Destination.ToTime.Second.Value))
+        startDateTimePicker.DateTime = New Date(Date.Now.Year, Date.Now.Month, Date.Now.Day, CInt(m_Destination.FromTime.Hour.Value), CInt(m_Destination.FromTime.Minute.Value), CInt(m_Destination.FromTime.Second.Value))
+        endDateTimePicker.DateTime = New Date(Date.Now.Year, Date.Now.Month, Date.Now.Day, CInt(m_Destination.ToTime.Hour.Value), CInt(m_Destination.ToTime.Minute.Value), CInt(m_Destination.ToTime.Second.Value))
 
         'Entered value is spec value not device object instance number
         If m_Destination.Recipient.Type.Value = BacnetRecipientType.Device Then

@@ -328,7 +328,7 @@ Partial Class HardwareOutputConfiguration
         Me.peObjectUnit.PropertyName = "Object unit:"
         Me.peObjectUnit.Size = New System.Drawing.Size(367, 25)
         Me.peObjectUnit.TabIndex = 1
-        Me.peObjectUnit.UnitsDisplayMode = Braretix.Gpl.UI.UnitNameModeDisplay.ShortName
+        Me.peObjectUnit.UnitsDisplayMode = Braretix.Gpl.UI.UIPlatforms.Bacnet.UnitNameModeDisplay.ShortName
         '
         'peCovMinSendTime
         '

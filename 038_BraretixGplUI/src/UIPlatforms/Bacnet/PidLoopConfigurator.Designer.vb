@@ -314,7 +314,7 @@ Partial Class PidLoopConfigurator
       Me.peUnit.PropertyName = "Object unit:"
       Me.peUnit.Size = New System.Drawing.Size(410, 25)
       Me.peUnit.TabIndex = 1
-      Me.peUnit.UnitsDisplayMode = Braretix.Gpl.UI.UnitNameModeDisplay.ShortName
+      Me.peUnit.UnitsDisplayMode = Braretix.Gpl.UI.UIPlatforms.Bacnet.UnitNameModeDisplay.ShortName
       '
       'PidLoopConfigurator
       '

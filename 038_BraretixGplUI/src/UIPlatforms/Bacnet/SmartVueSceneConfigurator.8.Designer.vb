@@ -86,7 +86,7 @@ Namespace UIPlatforms.Bacnet
             Me.BacnetUnitPropertyEditor2.PropertyName = "Object unit:"
             Me.BacnetUnitPropertyEditor2.Size = New System.Drawing.Size(408, 25)
             Me.BacnetUnitPropertyEditor2.TabIndex = 62
-            Me.BacnetUnitPropertyEditor2.UnitsDisplayMode = Braretix.Network.Win.UnitNameModeDisplay.ShortName
+            Me.BacnetUnitPropertyEditor2.UnitsDisplayMode = Braretix.Gpl.UI.UIPlatforms.Bacnet.UnitNameModeDisplay.ShortName
             '
             'SmartVueSceneConfigurator
             '

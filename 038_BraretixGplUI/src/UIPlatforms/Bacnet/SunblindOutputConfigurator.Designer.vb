@@ -212,7 +212,7 @@ Partial Class SunblindOutputConfigurator
         Me.peObjectUnit.PropertyName = "Object unit:"
         Me.peObjectUnit.Size = New System.Drawing.Size(380, 23)
         Me.peObjectUnit.TabIndex = 1
-        Me.peObjectUnit.UnitsDisplayMode = Braretix.Gpl.UI.UnitNameModeDisplay.ShortName
+        Me.peObjectUnit.UnitsDisplayMode = Braretix.Gpl.UI.UIPlatforms.Bacnet.UnitNameModeDisplay.ShortName
         '
         'peCovIncrement
         '
@@ -304,7 +304,7 @@ Partial Class SunblindOutputConfigurator
         Me.BacnetUnitPropertyEditor1.PropertyName = "Object unit:"
         Me.BacnetUnitPropertyEditor1.Size = New System.Drawing.Size(380, 23)
         Me.BacnetUnitPropertyEditor1.TabIndex = 6
-        Me.BacnetUnitPropertyEditor1.UnitsDisplayMode = Braretix.Gpl.UI.UnitNameModeDisplay.ShortName
+        Me.BacnetUnitPropertyEditor1.UnitsDisplayMode = Braretix.Gpl.UI.UIPlatforms.Bacnet.UnitNameModeDisplay.ShortName
         '
         'NumericPropertyEditor2
         '

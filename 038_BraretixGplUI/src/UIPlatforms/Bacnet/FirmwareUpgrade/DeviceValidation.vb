@@ -233,8 +233,8 @@ Public Class DeviceValidation
                 timeToStartReadVersion = timeToStartReadVersion.AddSeconds(additionalTimeForDelta)
             End If
 
-            If DateTime.Now < timeToStartReadVersion Then
-                Dim sleepMilliSeconds = timeToStartReadVersion.Subtract(DateTime.Now).TotalMilliseconds
+            If Date.Now < timeToStartReadVersion Then
+                Dim sleepMilliSeconds = timeToStartReadVersion.Subtract(Date.Now).TotalMilliseconds
                 m_Log.Trace("Sleeping thread for {0} sec. prior to reading the version...", Math.Max(0, sleepMilliSeconds) / 1000)
                 ' Time can pass between the check and the subtraction. Math.Max keeps the value
                 ' from going negative, which Thread.Sleep would reject or treat as infinite.
@@ -243,7 +243,7 @@ Public Class DeviceValidation
 
             ' Polls with no pause until a non-zero version arrives or the validation deadline
             ' passes. If that deadline is already past, this loop never runs.
-            While (DateTime.Now < timeStartVersion) AndAlso updatedFirmwareVersion.CompareTo(NullVersion) = 0
+            While (Date.Now < timeStartVersion) AndAlso updatedFirmwareVersion.CompareTo(NullVersion) = 0
                 m_Log.Trace("Reading version from device...")
                 updatedFirmwareVersion = GetDeviceVersionFromPlatform(info)
                 m_Log.Trace("Device version is " & updatedFirmwareVersion.ToString)
