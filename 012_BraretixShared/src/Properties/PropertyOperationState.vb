@@ -52,6 +52,21 @@ Namespace Properties
     NoAccess
     AlwaysReadOnly
     NotStarted
+    ''' <summary>
+    ''' States the IP model's resources name when they set a property's operational state.
+    ''' </summary>
+    Modifiable
+    Idle
+    InvisibleAndReadOnly
+    Serialization
+    Saving
+    Fixed
+    Commissioning
+    Always
+    DisplayedReadOnly
+    Frozen
+    Reconfigure
+    None
   End Enum
 #End Region
 

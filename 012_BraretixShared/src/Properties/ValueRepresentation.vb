@@ -37,6 +37,17 @@ Namespace Properties
     Text
     User
     Value
+    ''' <summary>
+    ''' Forms the IP model's resources ask for; the writers treat them as the default form.
+    ''' </summary>
+    Simulator
+    Code
+    IDLiteral
+    ValueOnly
+    UseDefaultValueRepresentation
+    Strict
+    DisplayName
+    Unspecified
   End Enum
 End Namespace
 #End Region

@@ -14,6 +14,12 @@ Public Enum XmlRepresentation
     ''' </summary>
   AsAttribute
   AsValue
+    ''' <summary>
+    ''' The names some parts use for AsAttribute and AsElement.
+    ''' </summary>
+  Attribute = AsAttribute
+  Element = AsElement
+  InnerText
 End Enum
 #End Region
 

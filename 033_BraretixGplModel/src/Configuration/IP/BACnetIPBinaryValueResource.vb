@@ -62,7 +62,7 @@ Namespace Configuration.IP
         ''' </summary>
         <Category("BACnet Properties")>
         <DisplayName("Default value")>
-        <XmlElementName("RelinquishDefault")>
+        <[Shared].Properties.XmlElementName("RelinquishDefault")>
         <DefaultValue(False)>
         <Reportable(True, 25, "Default Value")>
         <DisplayValueProvider("GetFormattedDefaultValue")>

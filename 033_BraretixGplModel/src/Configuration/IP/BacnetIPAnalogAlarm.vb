@@ -18,7 +18,7 @@ Namespace Configuration.IP
 #Region " Properties "
 
 		<DisplayName("Limits enabled")> _
-		<XmlElementName("LimitEnable")> _
+		<[Shared].Properties.XmlElementName("LimitEnable")> _
 		<GroupProperties(True)> _
 		<OperationalAttribute(False, PropertyOperationState.ReadOnly)> _
 		Public ReadOnly Property LimitEnable() As GenericProperty(Of BacnetIPLimitsProperty)

@@ -110,7 +110,7 @@ Namespace Configuration.IP
         <DisplayName("Signal type")>
         <DefaultValue(BacnetIPOutputSignalType.Unassigned)>
         <CustomEnumProvider("OnQuerySupportedSignalTypes", False, True)>
-        <ValueRepresentation(Braretix.Shared.Properties.ValueRepresentation.NumericValue)>
+        <ValueRepresentation(Braretix.Shared.Properties.ValueRepresentation.AsNumeric)>
         <ResourceDrivenUserTrigger(True, True)>
         Public ReadOnly Property SignalType As GenericProperty(Of BacnetIPOutputSignalType)
             Get
@@ -182,7 +182,7 @@ Namespace Configuration.IP
         <Operational(False)>
         <DefaultValue(10)>
         <DisplayName("Period")>
-        <XmlElementName("PWMPeriod")>
+        <[Shared].Properties.XmlElementName("PWMPeriod")>
         <Range(2, 65)>
         Public ReadOnly Property PwmPeriod As PropertyWithUnits(Of Single)
             Get
@@ -197,7 +197,7 @@ Namespace Configuration.IP
         <Category("Configuration")>
         <Operational(False)>
         <DisplayName("Default value")>
-        <XmlElementName("RelinquishDefault")>
+        <[Shared].Properties.XmlElementName("RelinquishDefault")>
         <Reportable(True, 30, "Default Value")>
         <DisplayValueProvider("GetFormattedDefaultValue")>
         Public ReadOnly Property [Default] As PropertyWithUnits(Of Single)
@@ -209,8 +209,8 @@ Namespace Configuration.IP
         <Category("BACnet Properties")>
         <DisplayName("Object unit")>
         <DefaultValue(EngineeringUnits.NoUnit)>
-        <ValueRepresentation(Braretix.Shared.Properties.ValueRepresentation.NumericValue)>
-        <XmlElementName("Units")>
+        <ValueRepresentation(Braretix.Shared.Properties.ValueRepresentation.AsNumeric)>
+        <[Shared].Properties.XmlElementName("Units")>
         <Operational(False)>
         Public ReadOnly Property ObjectUnit As GenericProperty(Of EngineeringUnits)
             Get
@@ -234,7 +234,7 @@ Namespace Configuration.IP
         ''' </summary>
         <Category("BACnet Properties")>
         <DisplayName("COV max send time")>
-        <XmlElementName("CovMaxSendTime")>
+        <[Shared].Properties.XmlElementName("CovMaxSendTime")>
         <DefaultValue(300)>
         <Operational(False)>
         Public Overridable ReadOnly Property CovPeriod As PropertyWithUnits(Of Integer)
@@ -257,7 +257,7 @@ Namespace Configuration.IP
         <DisplayName("Broadcast mode")>
         <DefaultValue(BacnetIPNetworkValueBroadcastMode.None)>
         <Operational(False)>
-        <ValueRepresentation(Braretix.Shared.Properties.ValueRepresentation.NumericValue)>
+        <ValueRepresentation(Braretix.Shared.Properties.ValueRepresentation.AsNumeric)>
         <ResourceDrivenUserTrigger(True, True)>
         Public ReadOnly Property BroadcastMode As GenericProperty(Of BacnetIPNetworkValueBroadcastMode)
             Get
@@ -280,7 +280,7 @@ Namespace Configuration.IP
         ''' </summary>
         <Category("Options")>
         <DisplayName("Output mode")>
-        <XmlElementName("DuoTriac")>
+        <[Shared].Properties.XmlElementName("DuoTriac")>
         <XmlVisible(False)>
         <Operational(False)>
         Public ReadOnly Property DuoUseTriac As GenericProperty(Of Boolean)
@@ -304,7 +304,7 @@ Namespace Configuration.IP
         ''' </summary>
         <Category("Alarm")>
         <MergeInParent(True)>
-        <XmlElementName("")>
+        <[Shared].Properties.XmlElementName("")>
         Public ReadOnly Property AlarmProperty As GenericProperty(Of BacnetIPAlarm) Implements IBacnetIPAlarmProvider.AlarmProperty
             Get
                 Return Properties("Alarm")

@@ -555,7 +555,7 @@ Namespace Configuration.IP
         ''' Module number (keep only for backward compatibility)
         ''' </summary>
         <System.ComponentModel.Browsable(False)> _
-        <XmlElementName("Address")>
+        <[Shared].Properties.XmlElementName("Address")>
         Public ReadOnly Property ModuleNumber() As GenericProperty(Of Integer)
             Get
                 Return MyBase.Properties.Item("ModuleNumber")
@@ -621,7 +621,7 @@ Namespace Configuration.IP
         ''' </summary>
         ''' <remarks></remarks>
         <System.ComponentModel.Browsable(False)> _
-        <XmlElementName("RelinquishDefault")>
+        <[Shared].Properties.XmlElementName("RelinquishDefault")>
         Public ReadOnly Property DefaultAction() As PropertyWithUnits(Of Single)
             Get
                 Return MyBase.Properties.Item("DefaultAction")
@@ -686,7 +686,7 @@ Namespace Configuration.IP
         <System.ComponentModel.DisplayName("Object unit")> _
         <System.ComponentModel.DefaultValue(98)> _
         <ValueRepresentation(ValueRepresentation.Enumeration)> _
-        <XmlElementName("Units")>
+        <[Shared].Properties.XmlElementName("Units")>
         Public ReadOnly Property ObjectUnit() As GenericProperty(Of EngineeringUnits)
             Get
                 Return MyBase.Properties.Item("ObjectUnit")
@@ -743,7 +743,7 @@ Namespace Configuration.IP
         <System.ComponentModel.Browsable(False)> _
         <System.ComponentModel.Category("BACnet Properties")> _
         <System.ComponentModel.DisplayName("COV max send time")> _
-        <XmlElementName("CovMaxSendTime")> _
+        <[Shared].Properties.XmlElementName("CovMaxSendTime")> _
         <System.ComponentModel.DefaultValue(300)> _
         Public Overridable ReadOnly Property CovPeriod() As Network.Data.PropertyWithUnits(Of Integer)
             Get
@@ -791,7 +791,7 @@ Namespace Configuration.IP
         ''' <remarks></remarks>
         <System.ComponentModel.Category("Alarm")> _
         <MergeInParent(True)>
-        <XmlElementName("")>
+        <[Shared].Properties.XmlElementName("")>
         Public ReadOnly Property AlarmProperty() As GenericProperty(Of BacnetIPAlarm) Implements IBacnetIPAlarmProvider.AlarmProperty
             Get
                 Return MyBase.Properties.Item("Alarm")

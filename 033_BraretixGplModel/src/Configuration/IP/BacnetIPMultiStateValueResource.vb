@@ -46,7 +46,7 @@ Namespace Configuration.IP
         ''' </summary>
         <Category("BACnet Properties")>
         <DisplayName("Default value")>
-        <XmlElementName("RelinquishDefault")>
+        <[Shared].Properties.XmlElementName("RelinquishDefault")>
         <Reportable(True, 25, "Default Value")>
         <DisplayValueProvider("GetFormattedDefaultValue")>
         <DefaultValue(1)>

@@ -65,7 +65,7 @@ Public Class BacnetIPNetworkValueResource
     <DisplayName("Operation")>
     <DefaultValueAttribute(BacnetIPNetworkValueOperation.ReadRemoteProperty)>
     <CustomEnumProvider("OnGetSupportedOperation", False, True)>
-    <XmlElementName("ServiceType")>
+    <[Shared].Properties.XmlElementName("ServiceType")>
     <ResourceDrivenUserTrigger(True)>
     <ValueRepresentation(ValueRepresentation.ValueOnly)>
     <Reportable(True, 90, "Operation")>
@@ -1413,7 +1413,7 @@ Public Class BacnetIPNetworkValueResource
 
 #Region "ICustomProjectResourceInsertion Members"
 
-    Public Overridable Function InsertIntoProject(placeHolderInsertHelper As Gpl.Model.CodeLibrary.CodeSnippetPlaceHolderInsertHelper, prj As Gpl.Model.Project, preferredIndex As Integer, overrideConfiguration As Boolean) As CustomProjectResourceInsertionResult Implements Gpl.Model.CodeLibrary.ICustomProjectResourceInsertion.InsertIntoProject
+    Public Overridable Function InsertIntoProject(placeHolderInsertHelper As Gpl.Model.CodeLibrary.CodeSnippetPlaceHolderInsertHelper, prj As Gpl.Model.Project, preferredIndex As Integer, overrideConfiguration As Boolean) As CustomProjectResourceInsertionResult Implements Gpl.Model.Configuration.ICustomProjectResourceInsertion.InsertIntoProject
         Dim insertHelper As New BacnetIPNetworkValueResourceInsertHelper(placeHolderInsertHelper, prj)
 
         Return insertHelper.InsertNetworkValue(Me, preferredIndex, overrideConfiguration)

@@ -72,7 +72,7 @@ Namespace Configuration.IP
         ''' </summary>
         <Category("BACnet Properties"),
          DisplayName("COV max send time"),
-         XmlElementName("CovMaxSendTime"),
+         [Shared].Properties.XmlElementName("CovMaxSendTime"),
          DefaultValue(300)>
         Public Overridable ReadOnly Property CovPeriod As PropertyWithUnits(Of Integer)
             Get
@@ -107,7 +107,7 @@ Namespace Configuration.IP
 
         <Category("Alarm"),
          MergeInParent(True),
-         XmlElementName("")>
+         [Shared].Properties.XmlElementName("")>
         Public ReadOnly Property AlarmProperty As GenericProperty(Of BacnetIPAlarm) Implements IBacnetIPAlarmProvider.AlarmProperty
             Get
                 Return CType(Properties("Alarm"), GenericProperty(Of BacnetIPAlarm))

@@ -38,7 +38,7 @@ Namespace Configuration.IP
 
         <Category("BACnet Properties")>
         <DisplayName("Units")>
-        <XmlElementName("Units")>
+        <[Shared].Properties.XmlElementName("Units")>
         <ValueRepresentation(ValueRepresentation.Enumeration)>
         <DefaultValue(EngineeringUnits.NoUnits)>
         <Operational(False, PropertyOperationState.Commissioning)>
@@ -59,7 +59,7 @@ Namespace Configuration.IP
 
         <Category("BACnet Properties")>
         <DisplayName("Default value")>
-        <XmlElementName("RelinquishDefault")>
+        <[Shared].Properties.XmlElementName("RelinquishDefault")>
         <DefaultValue(Single.NaN)>
         <Operational(False, PropertyOperationState.Commissioning)>
         Public ReadOnly Property DefaultValue As GenericProperty(Of Single)

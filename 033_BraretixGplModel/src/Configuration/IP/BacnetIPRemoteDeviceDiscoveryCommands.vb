@@ -22,7 +22,7 @@ Namespace Configuration.IP
     <XmlElementName("Discovery")>
     <ObjectXmlWriter(GetType(ComponentXmlWriter))>
     Public Class BacnetIPRemoteDeviceObjectsDiscoveryRequestParameters
-        Inherits Component
+        Inherits [Shared].Properties.Component
 
         ''' <summary>
         ''' Overridden only to change attributes: Name is left out of the XML output.

@@ -98,7 +98,7 @@ Namespace Configuration.IP
    <XmlElementName("BacnetProperty")>
 	<ObjectXmlReader(GetType(ComponentXmlReader))>
 	Public Class BacnetIPRemoteDeviceObjectPropertyInfo
-	Inherits Component
+	Inherits [Shared].Properties.Component
 
 #Region " Props Area "
 
@@ -140,7 +140,7 @@ Namespace Configuration.IP
    <XmlElementName("BacnetObject")>
    <ObjectXmlReader(GetType(BacnetIPRemoteDeviceObjectInfoXmlReader))>
 	Public Class BacnetIPRemoteDeviceObjectInfo
-      Inherits Component
+      Inherits [Shared].Properties.Component
       Implements ISummarizedObjectIdentification
 
 #Region " Props Area "

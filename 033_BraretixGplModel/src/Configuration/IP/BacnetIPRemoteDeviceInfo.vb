@@ -16,7 +16,7 @@ Namespace Configuration.IP
      ObjectXmlReader(GetType(BacnetIPRemoteDeviceInfoXmlReader)),
      XmlElementName("Device")>
     Public Class BacnetIPRemoteDeviceInfo
-        Inherits Component
+        Inherits [Shared].Properties.Component
 
         ''' <inheritdoc />
         <Category("General"), ReadOnlyProperty(True), Reportable(True)>

@@ -115,7 +115,7 @@ Namespace Configuration.IP
         <DisplayName("Broadcast mode")>
         <ResourceDrivenUserTrigger(True)>
         <DefaultValue(0)>
-        <ValueRepresentation(ValueRepresentation.HexString)>
+        <ValueRepresentation(ValueRepresentation.AsHex)>
         Public ReadOnly Property BroadcastMode As GenericProperty(Of BacnetIPNetworkValueBroadcastMode)
             Get
                 Return Properties("BroadcastMode")
@@ -189,7 +189,7 @@ Namespace Configuration.IP
         <Category("BACnet Properties")>
         <DisplayName("Units")>
         <XmlElementName("Units")>
-        <ValueRepresentation(ValueRepresentation.HexString)>
+        <ValueRepresentation(ValueRepresentation.AsHex)>
         <UnitGroupRestriction("Pressure")>
         <DefaultValue(95)>
         Public ReadOnly Property ObjectUnit As GenericProperty(Of EngineeringUnits)

@@ -79,7 +79,7 @@ Namespace Configuration.IP
 
         <ValueRepresentation(ValueRepresentation.String)>
         <Browsable(False)>
-        <DefaultValue(ModbusPointByteOrdering.Standard)>
+        <DefaultValue(ModbusPointByteOrdering.NoSwap)>
         Public ReadOnly Property Int16ByteOrdering() As GenericProperty(Of ModbusPointByteOrdering)
             Get
                 Return Properties("Int16ByteOrdering")
@@ -88,7 +88,7 @@ Namespace Configuration.IP
 
         <ValueRepresentation(ValueRepresentation.String)>
         <Browsable(False)>
-        <DefaultValue(ModbusPointByteOrdering.Standard)>
+        <DefaultValue(ModbusPointByteOrdering.NoSwap)>
         Public ReadOnly Property Int32ByteOrdering() As GenericProperty(Of ModbusPointByteOrdering)
             Get
                 Return Properties("Int32ByteOrdering")
@@ -97,7 +97,7 @@ Namespace Configuration.IP
 
         <ValueRepresentation(ValueRepresentation.String)>
         <Browsable(False)>
-        <DefaultValue(ModbusPointByteOrdering.Standard)>
+        <DefaultValue(ModbusPointByteOrdering.NoSwap)>
         Public ReadOnly Property Int64ByteOrdering() As GenericProperty(Of ModbusPointByteOrdering)
             Get
                 Return Properties("Int64ByteOrdering")
@@ -106,7 +106,7 @@ Namespace Configuration.IP
 
         <ValueRepresentation(ValueRepresentation.String)>
         <Browsable(False)>
-        <DefaultValue(ModbusPointByteOrdering.Standard)>
+        <DefaultValue(ModbusPointByteOrdering.NoSwap)>
         Public ReadOnly Property FloatByteOrdering() As GenericProperty(Of ModbusPointByteOrdering)
             Get
                 Return Properties("FloatByteOrdering")
@@ -115,7 +115,7 @@ Namespace Configuration.IP
 
         <ValueRepresentation(ValueRepresentation.String)>
         <Browsable(False)>
-        <DefaultValue(ModbusPointByteOrdering.Standard)>
+        <DefaultValue(ModbusPointByteOrdering.NoSwap)>
         Public ReadOnly Property DoubleByteOrdering() As GenericProperty(Of ModbusPointByteOrdering)
             Get
                 Return Properties("DoubleByteOrdering")

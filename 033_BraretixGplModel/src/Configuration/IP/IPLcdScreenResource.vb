@@ -52,7 +52,7 @@ Public Class IPLcdScreenResource
     <Category(MainScreenCategory)> _
     <DisplayName("Lines")> _
     <XmlElementPath(MainScreenXmlPath)> _
-    <XmlElementName("")> _
+    <[Shared].Properties.XmlElementName("")> _
     <ManageableCollection(True, MaxCount:=MaxMainScreenLines)> _
     Public ReadOnly Property MainScreenLines() As GenericProperty(Of ObjectPropertyContainerCollection(Of LcdScreenTextLineInfo))
         Get
@@ -75,7 +75,7 @@ Public Class IPLcdScreenResource
     <DisplayName("Lines")> _
     <XmlVisible(False)> _
     <XmlElementPath(AboutScreenXmlPath)> _
-    <XmlElementName("")> _
+    <[Shared].Properties.XmlElementName("")> _
     <ManageableCollection(True, MaxCount:=MaxAboutScreenLines)> _
     <[Operational](False)> _
     Public ReadOnly Property AboutScreenLines() As GenericProperty(Of ObjectPropertyContainerCollection(Of LcdScreenTextLineInfo))
@@ -105,7 +105,7 @@ Public Class IPLcdScreenResource
     <Category(SecurityCategory)> _
     <DisplayName("Users")> _
     <XmlElementPath(UsersXmlPath)> _
-    <XmlElementName("")> _
+    <[Shared].Properties.XmlElementName("")> _
 <ManageableCollection(True, MaxCount:=MaxUsers)> _
     Public ReadOnly Property Users() As GenericProperty(Of ObjectPropertyContainerCollection(Of LcdScreenUserInfo))
         Get
@@ -115,7 +115,7 @@ Public Class IPLcdScreenResource
 
     <Category(SecurityCategory)> _
     <Browsable(False)> _
-    <XmlElementName("")> _
+    <[Shared].Properties.XmlElementName("")> _
     <XmlElementPath(FavoritesXmlPath)> _
     Public ReadOnly Property FavoritesGroups() As GenericProperty(Of ObjectPropertyContainerCollection(Of LcdScreenFavoriteGroupInfo))
         Get
@@ -136,7 +136,7 @@ Public Class IPLcdScreenResource
     <Category(LanguagesCategory)> _
     <DisplayName("Available languages")> _
     <XmlElementPath(LanguagesXmlPath)> _
-    <XmlElementName("")> _
+    <[Shared].Properties.XmlElementName("")> _
     <ManageableCollection(True)> _
     <CollectionValidationMode(CollectionValidationMode.ShowEdit)> _
     Public ReadOnly Property Languages() As GenericProperty(Of ObjectPropertyContainerCollection(Of LcdScreenLanguageInfo))
@@ -499,7 +499,7 @@ Public Class IPLcdScreenResource
     #End Region
 
     #Region "Favorites Groups"
-    Private Sub OnFavoritesGroupAdded(ByVal sender As Object, ByVal e As Braretix.Shared.Collections.PowerListEventArgs(Of Braretix.Gpl.Model.FavoriteGroup))
+    Private Sub OnFavoritesGroupAdded(ByVal sender As Object, ByVal e As Braretix.Shared.Collections.PowerListEventArgs(Of Braretix.Gpl.Model.Configuration.FavoriteGroup))
         If FindFavoriteGroupInfo(e.Element.Name.Value) Is Nothing Then
             Me.FavoritesGroups.Value.Add(New LcdScreenFavoriteGroupInfo(e.Element))
             Me.FavoritesGroups.Save()
@@ -519,7 +519,7 @@ Public Class IPLcdScreenResource
         groupInfoToRename.Save()
     End Sub
 
-    Private Sub OnFavoritesGroupRemoved(ByVal sender As Object, ByVal e As Braretix.Shared.Collections.PowerListEventArgs(Of Braretix.Gpl.Model.FavoriteGroup))
+    Private Sub OnFavoritesGroupRemoved(ByVal sender As Object, ByVal e As Braretix.Shared.Collections.PowerListEventArgs(Of Braretix.Gpl.Model.Configuration.FavoriteGroup))
         Dim favoritesGroupToRemove As LcdScreenFavoriteGroupInfo = FindFavoriteGroupInfo(e.Element.Name.Value)
         If favoritesGroupToRemove IsNot Nothing Then
             Me.FavoritesGroups.Value.Remove(favoritesGroupToRemove)
@@ -528,7 +528,7 @@ Public Class IPLcdScreenResource
         RemoveHandler e.Element.Name.ValueChanged, AddressOf OnFavoritesGroupRenamed
     End Sub
 
-    Private Sub OnFavoritesGroupMoved(ByVal sender As Object, ByVal e As Braretix.Shared.Collections.PowerListMoveEventArgs(Of Braretix.Gpl.Model.FavoriteGroup))
+    Private Sub OnFavoritesGroupMoved(ByVal sender As Object, ByVal e As Braretix.Shared.Collections.PowerListMoveEventArgs(Of Braretix.Gpl.Model.Configuration.FavoriteGroup))
         Me.FavoritesGroups.Value.MoveItemToIndex(e.CurrentIndex, e.NewIndex)
     End Sub
 
@@ -542,7 +542,7 @@ Public Class IPLcdScreenResource
     End Function
 
     Public Sub SynchronizeFavoritesGroups()
-        For Each favoriteGroup As Braretix.Gpl.Model.FavoriteGroup In Me.ResourceManager.Favorites.Groups
+        For Each favoriteGroup As Braretix.Gpl.Model.Configuration.FavoriteGroup In Me.ResourceManager.Favorites.Groups
             If FindFavoriteGroupInfo(favoriteGroup.Name.Value) Is Nothing Then
                 Me.FavoritesGroups.Value.Add(New LcdScreenFavoriteGroupInfo(favoriteGroup))
                 Me.FavoritesGroups.Save()
@@ -559,7 +559,7 @@ Public Class IPLcdScreenResource
     Private Sub SortFavoritesGroups(ByVal prj As Project)
         Dim favoriteGroupCollection As FavoriteGroupCollection = prj.ResourceManager.Favorites.Groups
         For i As Integer = 0 To favoriteGroupCollection.Count - 1
-            Dim favoriteGroup As Braretix.Gpl.Model.FavoriteGroup = favoriteGroupCollection.Item(i)
+            Dim favoriteGroup As Braretix.Gpl.Model.Configuration.FavoriteGroup = favoriteGroupCollection.Item(i)
             Dim favoritesInfo As LcdScreenFavoriteGroupInfo = FindFavoriteGroupInfo(favoriteGroup.Name.Value)
             If favoritesInfo IsNot Nothing Then
                 Me.FavoritesGroups.Value.MoveItemToIndex(Me.FavoritesGroups.Value.IndexOf(favoritesInfo), i)

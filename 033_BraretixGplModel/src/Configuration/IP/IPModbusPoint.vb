@@ -14,8 +14,8 @@ Namespace Configuration.IP
   ''' A Modbus point on an IP device. It keeps its address range, data type choices, scaling and
   ''' BACnet binding consistent with RegisterType, AddressType, AccessType and units.
   ''' </summary>
-  <Serializable, XmlElementName("Point"), DefaultName("Modbus Point"), ObjectXmlWriter(GetType(IPModbusPointXmlWriter))> Public Class IPModbusPoint
-    Inherits Component
+  <Serializable, [Shared].Properties.XmlElementName("Point"), DefaultName("Modbus Point"), ObjectXmlWriter(GetType(IPModbusPointXmlWriter))> Public Class IPModbusPoint
+    Inherits [Shared].Properties.Component
     Implements IIPPointComponent
 
 #Region "Properties"
@@ -80,19 +80,19 @@ Namespace Configuration.IP
       End Get
     End Property
 
-    <DisplayName("Update interval"), Category("Timing"), DefaultValue(10), XmlRepresentation, XmlElementName("pollingInterval")> Public ReadOnly Property UpdateInterval As PropertyWithUnits(Of Single)
+    <DisplayName("Update interval"), Category("Timing"), DefaultValue(10), XmlRepresentation, [Shared].Properties.XmlElementName("pollingInterval")> Public ReadOnly Property UpdateInterval As PropertyWithUnits(Of Single)
       Get
         Return Properties("UpdateInterval")
       End Get
     End Property
 
-    <DisplayName("Scale"), Category("Programming Value"), DefaultValue(1), NumericPrecision(7), XmlRepresentation, Operational(True), CustomValidator("OnValidateScale"), XmlElementName("ValueScale")> Public Overridable ReadOnly Property Scale As GenericProperty(Of Single)
+    <DisplayName("Scale"), Category("Programming Value"), DefaultValue(1), NumericPrecision(7), XmlRepresentation, Operational(True), CustomValidator("OnValidateScale"), [Shared].Properties.XmlElementName("ValueScale")> Public Overridable ReadOnly Property Scale As GenericProperty(Of Single)
       Get
         Return Properties("Scale")
       End Get
     End Property
 
-    <DisplayName("Offset"), Category("Programming Value"), DefaultValue(0), NumericPrecision(7), XmlRepresentation, Operational(True), XmlElementName("ValueOffset")> Public Overridable ReadOnly Property Offset As GenericProperty(Of Single)
+    <DisplayName("Offset"), Category("Programming Value"), DefaultValue(0), NumericPrecision(7), XmlRepresentation, Operational(True), [Shared].Properties.XmlElementName("ValueOffset")> Public Overridable ReadOnly Property Offset As GenericProperty(Of Single)
       Get
         Return Properties("Offset")
       End Get

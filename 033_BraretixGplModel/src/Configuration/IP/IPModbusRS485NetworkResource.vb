@@ -43,7 +43,7 @@ Namespace Configuration.IP
         <Category("General")>
         <DisplayName("Object name")>
         <SerializableProperty(False)>
-        <XmlElementName("Name")>
+        <[Shared].Properties.XmlElementName("Name")>
         Public Overridable ReadOnly Property ObjectName As ReflectionMemberProperty(Of String)
             Get
                 Return DirectCast(Properties("ObjectName"), ReflectionMemberProperty(Of String))
@@ -86,7 +86,7 @@ Namespace Configuration.IP
         <DisplayName("Parity")>
         <Category("Network")>
         <DefaultValue(0)>
-        <ValueRepresentation(ValueRepresentation.Numeric)>
+        <ValueRepresentation(ValueRepresentation.AsNumeric)>
         Public ReadOnly Property Parity As GenericProperty(Of ModbusNetworkSerialParity)
             Get
                 Return DirectCast(Properties("Parity"), GenericProperty(Of ModbusNetworkSerialParity))
@@ -120,7 +120,7 @@ Namespace Configuration.IP
         <Browsable(False)>
         <Category("Network")>
         <DefaultValue(0)>
-        <ValueRepresentation(ValueRepresentation.Numeric)>
+        <ValueRepresentation(ValueRepresentation.AsNumeric)>
         Public ReadOnly Property DataMode As GenericProperty(Of ModbusNetworkSerialDataMode)
             Get
                 Return DirectCast(Properties("DataMode"), GenericProperty(Of ModbusNetworkSerialDataMode))

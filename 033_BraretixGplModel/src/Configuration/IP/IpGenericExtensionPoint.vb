@@ -14,12 +14,12 @@ Namespace Configuration.IP
     ''' Represents a generic extension point.
     ''' </summary>
     <Serializable()>
-    <XmlElementName("Point")>
+    <[Shared].Properties.XmlElementName("Point")>
     <DefaultName("Generic Extension Point")>
     <ObjectXmlReader(GetType(IPGenericExtensionPointXmlReader))>
     <ObjectXmlWriter(GetType(IPGenericExtensionPointXmlWriter))>
     Public Class IPGenericExtensionPoint
-        Inherits Component
+        Inherits [Shared].Properties.Component
 
 #Region " Private members "
 
@@ -225,7 +225,7 @@ Namespace Configuration.IP
 
 #Region " Public area "
 
-        Public Overrides Sub CopyTo(target As Component)
+        Public Overrides Sub CopyTo(target As [Shared].Properties.Component)
             ' The caller's validator setting is captured so that Finally can restore it whatever
             ' happens.
             Dim propertyValidatorsEnabled = target.PropertyValidatorsEnabled

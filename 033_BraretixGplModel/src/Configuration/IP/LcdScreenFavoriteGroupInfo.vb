@@ -13,7 +13,7 @@ Namespace Configuration.IP
     <DisplayName("")>
     <ObjectXmlWriter(GetType(ComponentXmlWriter))>
     Public Class LcdScreenFavoriteGroupInfo
-        Inherits Component
+        Inherits [Shared].Properties.Component
 
 #Region " Properties "
 

@@ -16,7 +16,7 @@ Namespace Configuration.IP
     <DisplayName("")>
     <ObjectXmlWriter(GetType(ComponentXmlWriter))>
     Public Class LcdScreenLanguageInfo
-        Inherits Component
+        Inherits [Shared].Properties.Component
 
 #Region " Fields "
         ''' <summary>

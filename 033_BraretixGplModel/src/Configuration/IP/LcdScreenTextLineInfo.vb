@@ -15,7 +15,7 @@ Namespace Configuration.IP
     <DisplayName("")>
     <ObjectXmlWriter(GetType(ComponentXmlWriter))>
     Public Class LcdScreenTextLineInfo
-        Inherits Component
+        Inherits [Shared].Properties.Component
 
 #Region " Properties "
 
@@ -31,7 +31,7 @@ Namespace Configuration.IP
         ''' The text becomes the value of the Line element itself.
         ''' </summary>
         <DisplayName("")>
-        <XmlRepresentation(XmlRepresentation.Value)>
+        <XmlRepresentation(XmlRepresentation.AsValue)>
         <BindableProperty(False)>
         Public ReadOnly Property Text As GenericProperty(Of String)
             Get

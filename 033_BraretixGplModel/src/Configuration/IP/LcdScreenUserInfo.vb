@@ -14,7 +14,7 @@ Namespace Configuration.IP
     <DisplayName("")>
     <ObjectXmlWriter(GetType(ComponentXmlWriter))>
     Public Class LcdScreenUserInfo
-        Inherits Component
+        Inherits [Shared].Properties.Component
 
 #Region " Methods "
 

@@ -39,7 +39,7 @@ Namespace Configuration.IP
 		
 		#Region " Properties "
 
-		Public Shadows ReadOnly Property Tree() As LogicalTree
+		Public Shadows ReadOnly Property Tree() As LogicalTree Implements ILogicalTreeNode.Tree
 			Get
 				Return DirectCast(MyBase.Tree, LogicalTree)
 			End Get

@@ -10,7 +10,7 @@ Public Class BacnetIPCalendar
 
     Inherits Block
 
-    Implements Configuration.IP.ILimitedResource
+    Implements Shapes.Blocks.ILimitedResource
     Implements ISelfResourceManageable
 
     'Blocks which have specific behavior with the resource manager have this property
@@ -41,7 +41,7 @@ Public Class BacnetIPCalendar
 
 #Region "Resource manager"
 
-    Public Property Index As Integer Implements configuration.IP.ILimitedResource.Index
+    Public Property Index As Integer Implements Shapes.Blocks.ILimitedResource.Index
         Get
             Return IndexProperty.Value
         End Get
@@ -50,13 +50,13 @@ Public Class BacnetIPCalendar
         End Set
     End Property
 
-    Public ReadOnly Property IndexProperty As LimitedResourceProperty Implements configuration.IP.ILimitedResource.IndexProperty
+    Public ReadOnly Property IndexProperty As LimitedResourceProperty Implements Shapes.Blocks.ILimitedResource.IndexProperty
         Get
             Return Me.Properties("Index")
         End Get
     End Property
 
-    Public Overridable ReadOnly Property ResourceType As Type Implements configuration.IP.ILimitedResource.ResourceType
+    Public Overridable ReadOnly Property ResourceType As Type Implements Shapes.Blocks.ILimitedResource.ResourceType
         Get
             Return GetType(Configuration.IP.BacnetIPCalendarResource)
         End Get
@@ -119,7 +119,7 @@ Public Class BacnetIPCalendar
     ''' <summary>
     ''' Rebuilds ports only; width and formats are not set in this path.
     ''' </summary>
-    Protected Sub New(info As Runtime.Serialization.SerializationInfo, context As Runtime.Serialization.StreamingContext)
+    Protected Sub New(info As System.Runtime.Serialization.SerializationInfo, context As System.Runtime.Serialization.StreamingContext)
         MyBase.New(info, context)
         Me.CreatePorts()
     End Sub

@@ -11,7 +11,7 @@ Public Class BacnetIPSchedule
 
     Inherits Block
 
-    Implements Configuration.IP.ILimitedResource
+    Implements Shapes.Blocks.ILimitedResource
     Implements ISelfResourceManageable
 
     'Blocks which have specific behavior with the resource manager have this property
@@ -42,7 +42,7 @@ Public Class BacnetIPSchedule
 
 #Region "Resource manager"
 
-    Public Property Index As Integer Implements configuration.IP.ILimitedResource.Index
+    Public Property Index As Integer Implements Shapes.Blocks.ILimitedResource.Index
         Get
             Return IndexProperty.Value
         End Get
@@ -52,7 +52,7 @@ Public Class BacnetIPSchedule
     End Property
 
 
-    Public ReadOnly Property IndexProperty As LimitedResourceProperty Implements configuration.IP.ILimitedResource.IndexProperty
+    Public ReadOnly Property IndexProperty As LimitedResourceProperty Implements Shapes.Blocks.ILimitedResource.IndexProperty
         Get
             ' Only valid after CreateProperties has added "Index"; Index and ProgrammaticName both
             ' depend on it.
@@ -60,7 +60,7 @@ Public Class BacnetIPSchedule
         End Get
     End Property
 
-    Public Overridable ReadOnly Property ResourceType As Type Implements configuration.IP.ILimitedResource.ResourceType
+    Public Overridable ReadOnly Property ResourceType As Type Implements Shapes.Blocks.ILimitedResource.ResourceType
         Get
             Return GetType(Configuration.IP.BacnetIPScheduleResource)
         End Get
@@ -149,7 +149,7 @@ Public Class BacnetIPSchedule
     ''' This path only rebuilds the ports. Width and port formats are not set here, unlike in the
     ''' parameterless constructor.
     ''' </summary>
-    Protected Sub New(info As Runtime.Serialization.SerializationInfo, context As Runtime.Serialization.StreamingContext)
+    Protected Sub New(info As System.Runtime.Serialization.SerializationInfo, context As System.Runtime.Serialization.StreamingContext)
         MyBase.New(info, context)
         Me.CreatePorts()
     End Sub

@@ -11,7 +11,7 @@ Public Class BacnetIPTimer
 
     Inherits Block
 
-    Implements Configuration.IP.ILimitedResource, Configuration.IPersistentValue
+    Implements Shapes.Blocks.ILimitedResource, Shapes.Blocks.IPersistentValue
     Implements ISelfResourceManageable
     Implements IDynamicIOBlock
 
@@ -44,7 +44,7 @@ Public Class BacnetIPTimer
 
 #Region "Resource manager"
 
-    Public Property Index As Integer Implements configuration.IP.ILimitedResource.Index
+    Public Property Index As Integer Implements Shapes.Blocks.ILimitedResource.Index
         Get
             Return IndexProperty.Value
         End Get
@@ -54,13 +54,13 @@ Public Class BacnetIPTimer
     End Property
 
 
-    Public ReadOnly Property IndexProperty As LimitedResourceProperty Implements configuration.IP.ILimitedResource.IndexProperty
+    Public ReadOnly Property IndexProperty As LimitedResourceProperty Implements Shapes.Blocks.ILimitedResource.IndexProperty
         Get
             Return Me.Properties("Index")
         End Get
     End Property
 
-    Public Overridable ReadOnly Property ResourceType As Type Implements configuration.IP.ILimitedResource.ResourceType
+    Public Overridable ReadOnly Property ResourceType As Type Implements Shapes.Blocks.ILimitedResource.ResourceType
         Get
             Return GetType(Configuration.IP.BacnetIPTimerResource)
         End Get

@@ -74,21 +74,21 @@ Namespace Shapes.Blocks.IP
 
 #Region " EXPOSED PORTS "
         <ComponentModel.Browsable(False)> _
-        Public ReadOnly Property DoZeroInput() As Ports.InputPort
+        Public ReadOnly Property DoZeroInput() As Blocks.InputPort
             Get
-                Return CType(InputPorts("DoZero"), Ports.InputPort)
+                Return CType(InputPorts("DoZero"), Blocks.InputPort)
             End Get
         End Property
         <ComponentModel.Browsable(False)> _
-        Public ReadOnly Property AlarmInhibitInput() As Ports.InputPort
+        Public ReadOnly Property AlarmInhibitInput() As Blocks.InputPort
             Get
-                Return CType(InputPorts("AlarmInhibit"), Ports.InputPort)
+                Return CType(InputPorts("AlarmInhibit"), Blocks.InputPort)
             End Get
         End Property
         <ComponentModel.Browsable(False)> _
-        Public ReadOnly Property Output() As Ports.OutputPort
+        Public ReadOnly Property Output() As Blocks.OutputPort
             Get
-                Return CType(OutputPorts("Output"), Ports.OutputPort)
+                Return CType(OutputPorts("Output"), Blocks.OutputPort)
             End Get
         End Property
 #End Region
@@ -112,9 +112,9 @@ Namespace Shapes.Blocks.IP
         ''' must stay in step with them.
         ''' </summary>
         Private Sub CreatePorts()
-            Me.InputPorts.Add(New Ports.InputPort(Me, "DoZero", PortType.Analog, False, 1))
-            Me.InputPorts.Add(New Ports.InputPort(Me, "AlarmInhibit", PortType.Analog, False, 2))
-            Me.OutputPorts.Add(New Ports.OutputPort(Me, "Output", PortType.Analog, False))
+            Me.InputPorts.Add(New Blocks.InputPort(Me, "DoZero", PortType.Analog, False, 1))
+            Me.InputPorts.Add(New Blocks.InputPort(Me, "AlarmInhibit", PortType.Analog, False, 2))
+            Me.OutputPorts.Add(New Blocks.OutputPort(Me, "Output", PortType.Analog, False))
             ' AlarmInhibit starts hidden, while DoZero stays visible.
             AlarmInhibitInput.Visible = False
         End Sub

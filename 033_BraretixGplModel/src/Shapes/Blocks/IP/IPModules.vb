@@ -12,7 +12,7 @@ Namespace Shapes.Blocks.IP
     <Serializable()> _
     <SinglePlatformRequirement("IP.Bacnet")> _
     Public MustInherit Class GenericBacnetIPValueObject
-        Inherits Shapes.Block
+        Inherits Shapes.Blocks.Block
         Implements IGenericBlock
 
 #Region "Properties"
@@ -21,28 +21,28 @@ Namespace Shapes.Blocks.IP
         ''' </summary>
         Public MustOverride Function GetPrimeBlockType() As System.Type Implements IGenericBlock.GetPrimeBlockType
 
-        Public Overrides ReadOnly Property Category() As Shapes.BlockCategory
+        Public Overrides ReadOnly Property Category() As Shapes.Blocks.BlockCategory
             Get
                 Return BlockCategory.IPModules
             End Get
         End Property
 
         <System.ComponentModel.Browsable(False)> _
-        Public ReadOnly Property NumberInput() As Shapes.InputPort
+        Public ReadOnly Property NumberInput() As Shapes.Blocks.InputPort
             Get
                 Return Me.InputPorts("Number")
             End Get
         End Property
 
         <System.ComponentModel.Browsable(False)> _
-        Public ReadOnly Property InputInput() As Shapes.InputPort
+        Public ReadOnly Property InputInput() As Shapes.Blocks.InputPort
             Get
                 Return Me.InputPorts("Input")
             End Get
         End Property
 
         <System.ComponentModel.Browsable(False)> _
-        Public ReadOnly Property PriorityInput() As Shapes.InputPort
+        Public ReadOnly Property PriorityInput() As Shapes.Blocks.InputPort
             Get
                 Return Me.InputPorts("Priority")
             End Get
@@ -70,7 +70,7 @@ Namespace Shapes.Blocks.IP
         End Property
 
         <System.ComponentModel.Browsable(False)> _
-        Public ReadOnly Property OutputOutput() As Shapes.OutputPort
+        Public ReadOnly Property OutputOutput() As Shapes.Blocks.OutputPort
             Get
                 Return Me.OutputPorts("Output")
             End Get
@@ -451,10 +451,10 @@ Namespace Shapes.Blocks.IP
     <SinglePlatformRequirement("IP.Bacnet")> _
     <SinglePlatformRequirement("Template:BacnetHardwareOutputFloating")> _
     Public Class BacnetIPFloatingOutput
-        Inherits Shapes.Block
-        Implements Shapes.ISelfResourceManageable
-        Implements Shapes.ILimitedResource
-        Implements Shapes.IResourceDrivenContent
+        Inherits Shapes.Blocks.Block
+        Implements Shapes.Blocks.ISelfResourceManageable
+        Implements Shapes.Blocks.ILimitedResource
+        Implements Shapes.Blocks.IResourceDrivenContent
 
         ''' <summary>
         ''' Default programmatic name (without using resource name).
@@ -481,7 +481,7 @@ Namespace Shapes.Blocks.IP
             Return Shapes.Shape.GetBlockImage("FloatingOutput")
         End Function
 
-        Public Overrides ReadOnly Property Category() As Shapes.BlockCategory
+        Public Overrides ReadOnly Property Category() As Shapes.Blocks.BlockCategory
             Get
                 Return BlockCategory.Outputs
             End Get
@@ -496,7 +496,7 @@ Namespace Shapes.Blocks.IP
         <NonSerialized()> _
         Private m_ResourceManagementEnabled As Boolean = True
 
-        Private Property Braretix_Gpl_Model_Shapes_ISelfResourceManageable_ResourceManagementEnabled() As Boolean Implements Shapes.ISelfResourceManageable.ResourceManagementEnabled
+        Private Property Braretix_Gpl_Model_Shapes_ISelfResourceManageable_ResourceManagementEnabled() As Boolean Implements Shapes.Blocks.ISelfResourceManageable.ResourceManagementEnabled
             Get
                 Return m_ResourceManagementEnabled
             End Get
@@ -505,7 +505,7 @@ Namespace Shapes.Blocks.IP
             End Set
         End Property
 
-        Public ReadOnly Property IndexProperty() As Shapes.LimitedResourceProperty Implements Shapes.ILimitedResource.IndexProperty
+        Public ReadOnly Property IndexProperty() As Shapes.LimitedResourceProperty Implements Shapes.Blocks.ILimitedResource.IndexProperty
             Get
                 Return Me.Properties("Index")
             End Get
@@ -515,7 +515,7 @@ Namespace Shapes.Blocks.IP
         <System.ComponentModel.DisplayName("Number")> _
         <System.ComponentModel.Description("The output block number")> _
         <PropertyAllowUndefinedValue(False)> _
-        Public Property Index() As Integer Implements Shapes.ILimitedResource.Index
+        Public Property Index() As Integer Implements Shapes.Blocks.ILimitedResource.Index
             Get
                 ' CInt of an empty value gives 0.
                 Return CInt(Me.IndexProperty.Value)
@@ -525,7 +525,7 @@ Namespace Shapes.Blocks.IP
             End Set
         End Property
 
-        Public Overridable ReadOnly Property ResourceType() As System.Type Implements Shapes.ISelfResourceManageable.ResourceType
+        Public Overridable ReadOnly Property ResourceType() As System.Type Implements Shapes.Blocks.ISelfResourceManageable.ResourceType
             Get
                 Return GetType(Braretix.Gpl.Model.Configuration.IP.BacnetIPFloatingOutputResource)
             End Get
@@ -543,7 +543,7 @@ Namespace Shapes.Blocks.IP
         End Property
 
         <System.ComponentModel.Browsable(False)> _
-        Public ReadOnly Property PriorityInput() As Shapes.InputPort
+        Public ReadOnly Property PriorityInput() As Shapes.Blocks.InputPort
             Get
                 Return Me.InputPorts("Priority")
             End Get
@@ -641,7 +641,7 @@ Namespace Shapes.Blocks.IP
         ''' The port set is fixed by CreatePorts. Resource changes only alter program-only flags and
         ''' formats, never which ports exist.
         ''' </summary>
-        Public ReadOnly Property UseDynamicPortCreation() As Boolean Implements Shapes.IResourceDrivenContent.UseDynamicPortCreation
+        Public ReadOnly Property UseDynamicPortCreation() As Boolean Implements Shapes.Blocks.IResourceDrivenContent.UseDynamicPortCreation
             Get
                 Return False
             End Get
@@ -803,11 +803,11 @@ Namespace Shapes.Blocks.IP
         ''' <summary>
         ''' The argument is not consulted; the resource held by the index property is released.
         ''' </summary>
-        Public Sub DeattachFromResource(ByVal resource As Configuration.ConfigurableResource) Implements Shapes.IResourceDrivenContent.DetachFromResource
+        Public Sub DeattachFromResource(ByVal resource As Configuration.ConfigurableResource) Implements Shapes.Blocks.IResourceDrivenContent.DetachFromResource
             Me.IndexProperty.ReleaseResource()
         End Sub
 
-        Public Sub UpdateContent(ByVal resource As Configuration.ConfigurableResource) Implements Shapes.IResourceDrivenContent.UpdateContent
+        Public Sub UpdateContent(ByVal resource As Configuration.ConfigurableResource) Implements Shapes.Blocks.IResourceDrivenContent.UpdateContent
 
             ' Nothing is changed when no resource is given or the block is not yet part of a
             ' document.
@@ -832,7 +832,7 @@ Namespace Shapes.Blocks.IP
             End If
         End Sub
 
-        Protected Overrides Sub OnPortFormatChanged(ByVal e As Shapes.PortFormatChangedEventArgs)
+        Protected Overrides Sub OnPortFormatChanged(ByVal e As Shapes.Blocks.PortFormatChangedEventArgs)
             ' The base handler runs first. The resource update below then follows the port's own
             ' format change.
             MyBase.OnPortFormatChanged(e)
