@@ -129,5 +129,65 @@ Public Enum ResourceMode
     ''' </summary>
     SingleIndexAndResource          = SingleIndex Or SingleResource
 
+    ''' <summary>
+    ''' Modes the IP resources name. No file settles their values: each takes its own multiple of
+    ''' 2 ^ 11, so none sets a bit of the modes above.
+    ''' </summary>
+    Advanced                        = 1 * 2 ^ 11
+    AlarmingClient                  = 2 * 2 ^ 11
+    All                             = 3 * 2 ^ 11
+    AllModes                        = 4 * 2 ^ 11
+    AllowDeletion                   = 5 * 2 ^ 11
+    Application                     = 6 * 2 ^ 11
+    BACnetIP                        = 7 * 2 ^ 11
+    CanBeReadonlyInBlockEditor      = 8 * 2 ^ 11
+    CanBoth                         = 9 * 2 ^ 11
+    Configurable                    = 10 * 2 ^ 11
+    ConfigurationGroupOnly          = 11 * 2 ^ 11
+    ConfigurationOnly               = 12 * 2 ^ 11
+    DeltaResource                   = 13 * 2 ^ 11
+    Deployment                      = 14 * 2 ^ 11
+    Editable                        = 15 * 2 ^ 11
+    Edition                         = 16 * 2 ^ 11
+    Enabled                         = 17 * 2 ^ 11
+    Exclusive                       = 18 * 2 ^ 11
+    FileSystemClient                = 19 * 2 ^ 11
+    Finalizable                     = 20 * 2 ^ 11
+    GreenLine                       = 21 * 2 ^ 11
+    IP                              = 22 * 2 ^ 11
+    IPNetwork                       = 23 * 2 ^ 11
+    Include                         = 24 * 2 ^ 11
+    IsWriteableViaInputPortSet      = 25 * 2 ^ 11
+    LevelFive                       = 26 * 2 ^ 11
+    LevelFour                       = 27 * 2 ^ 11
+    LevelOne                        = 28 * 2 ^ 11
+    LevelThree                      = 29 * 2 ^ 11
+    LevelTwo                        = 30 * 2 ^ 11
+    Master                          = 31 * 2 ^ 11
+    NoHardware                      = 32 * 2 ^ 11
+    Normal                          = 33 * 2 ^ 11
+    NotModifiable                   = 34 * 2 ^ 11
+    OnDevice                        = 35 * 2 ^ 11
+    OnNetwork                       = 36 * 2 ^ 11
+    [Optional]                      = 37 * 2 ^ 11
+    OutputExposed                   = 38 * 2 ^ 11
+    OutputPhysical                  = 39 * 2 ^ 11
+    Programmed_Invisible            = 40 * 2 ^ 11
+    ProjectWithShapeOnly            = 41 * 2 ^ 11
+    [Public]                        = 42 * 2 ^ 11
+    Resource                        = 43 * 2 ^ 11
+    ResourceConfig                  = 44 * 2 ^ 11
+    ResourceInfo                    = 45 * 2 ^ 11
+    ResourceUserDefinedParameters   = 46 * 2 ^ 11
+    Reuse                           = 47 * 2 ^ 11
+    SandboxHardwareIPModule         = 48 * 2 ^ 11
+    Service                         = 49 * 2 ^ 11
+    ShowAsBlock                     = 50 * 2 ^ 11
+    Standalone                      = 51 * 2 ^ 11
+    Standard                        = 52 * 2 ^ 11
+    System                          = 53 * 2 ^ 11
+    TestingConfiguration            = 54 * 2 ^ 11
+    WithNetworkInputs               = 55 * 2 ^ 11
+
 End Enum
 End Namespace

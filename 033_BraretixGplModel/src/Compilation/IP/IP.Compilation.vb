@@ -159,7 +159,7 @@ Namespace Compilation.IP
     ''' Adds one instruction to collect data for the debug point.  Creates a debug point if required.
     ''' </summary>
     ''' <param name="output"></param>
-    Public Overrides Sub AddDebugPoint(output As IOutputPort)
+    Public Overrides Sub AddDebugPoint(output As Shapes.Blocks.IOutputPort)
       ' Each output port gets at most one debug point; repeated calls add no further instruction.
       If ContainsDebugPoint(output) Then
         Return

@@ -37,8 +37,8 @@ Namespace Configuration.IP
         Public Shared ReadOnly Property AlarmImage As Image = ResourceUsageInfo.ConvertImageToResourceColorScheme(DirectCast(ResourceObjectStore.GetResourceObject("Alarm", "BlockImages", My.Resources.BlockImages.ResourceManager), Image))
         Public Shared ReadOnly Property TrendLogImage As Image = ResourceUsageInfo.ConvertImageToResourceColorScheme(DirectCast(ResourceObjectStore.GetResourceObject("TrendLog", "BlockImages", My.Resources.BlockImages.ResourceManager), Image))
 
-        <ComponentModel.DisplayName("Description")>
-        <ComponentModel.Category("General")>
+        <System.ComponentModel.DisplayName("Description")>
+        <System.ComponentModel.Category("General")>
         <XmlVisible(False)>
         <SerializableProperty(False)>
         Public Overridable ReadOnly Property ObjectDescription As ReflectionMemberProperty(Of String)

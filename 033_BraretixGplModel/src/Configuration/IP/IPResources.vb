@@ -316,24 +316,24 @@ Namespace Configuration.IP
       End Get
     End Property
 
-    Private ReadOnly Property ObjectType() As ObjectType Implements IBacnetObjectResource.ObjectType
+    Private ReadOnly Property ObjectType() As ObjectType Implements Configuration.Common.IBacnetObjectResource.ObjectType
       Get
         Return ObjectType.Device
       End Get
     End Property
 
-    Private ReadOnly Property ObjectInstance() As Integer Implements IBacnetObjectResource.ObjectInstance
+    Private ReadOnly Property ObjectInstance() As Integer Implements Configuration.Common.IBacnetObjectResource.ObjectInstance
       Get
         ' The instance number is always 1, so the identifier is always (Device, 1).
         Return 1
       End Get
     End Property
 
-    Private Function GetObjectIdentifier() As ObjectIdentifier Implements IBacnetObjectResource.GetObjectIdentifier
+    Private Function GetObjectIdentifier() As ObjectIdentifier Implements Configuration.Common.IBacnetObjectResource.GetObjectIdentifier
       Return New ObjectIdentifier(ObjectType, ObjectInstance)
     End Function
 
-    Public Function HasPriorityTable() As Boolean Implements IBacnetObjectResource.HasPriorityTable
+    Public Function HasPriorityTable() As Boolean Implements Configuration.Common.IBacnetObjectResource.HasPriorityTable
       Return False
     End Function
 
@@ -385,7 +385,7 @@ Namespace Configuration.IP
     End Property
 
     <EditorTypeResolverAttribute(GetType(ScheduleXmlResourcePropertyEditorTypeResolver))>
-    Public Overridable ReadOnly Property XmlConfiguration() As StringProperty
+    Public Overridable ReadOnly Property XmlConfiguration() As StringProperty Implements IScheduleXmlConfigurationResource.XmlConfiguration
       Get
         Return Properties("XmlConfiguration")
       End Get

@@ -1249,7 +1249,7 @@ Namespace Platforms.IP
             Return deviceProject
         End Function
 
-        Public Overridable Sub WriteProjectControllerSpecificDataToDevice(project As Project)
+        Public Overridable Sub WriteProjectControllerSpecificDataToDevice(project As Project) Implements ISupportsProjectControllerSpecificData.WriteProjectControllerSpecificDataToDevice
             Dim dataStore As New IPControllerSpecificDataStore(project.Identifier)
             IPControllerSpecificDataHelper.GatherProjectControllerSpecificData(project, dataStore)
             IPControllerSpecificDataHelper.WriteControllerSpecificDataToDevice(dataStore, project.DevicePlatform)

@@ -83,7 +83,7 @@ Namespace Platforms.IP.Rest
 
         Private m_Owner As Network.Data.INetworkObject
 
-        Public ReadOnly Property Owner As Network.Data.INetworkObject
+        Public ReadOnly Property Owner As Network.Data.INetworkObject Implements IGfxService.Owner
             Get
                 Return m_Owner
             End Get
