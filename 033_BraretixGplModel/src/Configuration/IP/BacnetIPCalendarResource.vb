@@ -58,7 +58,7 @@ Namespace Configuration.IP
         End Property
 
         <XmlVisible(False)>
-        Public Overridable ReadOnly Property XmlConfiguration As StringProperty
+        Public Overridable ReadOnly Property XmlConfiguration As StringProperty Implements ICalendarXmlConfigurationResource.XmlConfiguration
             Get
                 Return DirectCast(MyBase.Properties("XmlConfiguration"), StringProperty)
             End Get

@@ -32,7 +32,7 @@ Namespace Configuration.IP
 
 #Region "Properties"
         ''' <inheritdoc/>
-        Public MustOverride ReadOnly Property ObjectType() As ObjectType Implements Common.IBacnetObjectResource.ObjectType
+        Public MustOverride ReadOnly Property ObjectType() As ObjectType Implements Common.IBacnetObjectResource.ObjectType, Bacnet.IBacnetObjectInfoProvider.ObjectType
         ''' <summary>
         ''' Gets the configurable object types.
         ''' </summary>
@@ -132,7 +132,7 @@ Namespace Configuration.IP
         <DisplayName("")>
         <MergableProperty(False)>
         <ManageableCollectionAttribute(True, RequestAddableContentTypeMethodName:="RequestTagsAddableContentTypes")>
-        Public Overridable ReadOnly Property TagsProperty As GenericProperty(Of ObjectPropertyContainerCollection(Of TagComponent))
+        Public Overridable ReadOnly Property TagsProperty As GenericProperty(Of ObjectPropertyContainerCollection(Of TagComponent)) Implements ITaggablePropertyContainer.TagsProperty
             Get
                 Return Properties("Tags")
             End Get
@@ -197,7 +197,7 @@ Namespace Configuration.IP
         ''' Determines if the resource has a priority table
         ''' </summary>
         ''' <returns>True if the resource has a priority table</returns>
-        Public Overridable Function HasPriorityTable() As Boolean
+        Public Overridable Function HasPriorityTable() As Boolean Implements Common.IBacnetObjectResource.HasPriorityTable
             Return False
         End Function
         ''' <inheritdoc/>

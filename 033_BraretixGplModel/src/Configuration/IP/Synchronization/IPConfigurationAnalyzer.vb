@@ -60,7 +60,7 @@ Public Class IPConfigurationAnalyzer
         End Get
     End Property
 
-    Public ReadOnly Property Project As Project
+    Public ReadOnly Property Project As Project Implements Common.Synchronization.IConfigurationAnalyzer.Project
         Get
             Return m_Project
         End Get
@@ -168,7 +168,7 @@ Public Class IPConfigurationAnalyzer
     ''' <summary>
     ''' Analyzes the project configuration for data synchronization.
     ''' </summary>
-    Public Sub AnalyzeConfiguration()
+    Public Sub AnalyzeConfiguration() Implements Common.Synchronization.IConfigurationWriteAnalyzer.AnalyzeConfiguration
         ' m_ProgramEntriesToUpdate is not cleared here. AnalyzeProgramCode fills it separately.
         m_ConfigurationEntriesToUpdate.Clear()
         m_ResourcesToDelete.Clear()
@@ -346,7 +346,7 @@ Public Class IPConfigurationAnalyzer
     ''' <summary>
     ''' Analyzes the project code.
     ''' </summary>
-    Public Sub AnalyzeProgramCode()
+    Public Sub AnalyzeProgramCode() Implements Common.Synchronization.IConfigurationWriteAnalyzer.AnalyzeProgramCode
         m_ProgramEntriesToUpdate.Clear()
 
         ProcessCompilation()

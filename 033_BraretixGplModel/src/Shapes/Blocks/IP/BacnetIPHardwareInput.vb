@@ -177,7 +177,7 @@ Namespace Shapes.Blocks.IP
             End Set
         End Property
 
-        Public Overridable ReadOnly Property ResourceType As Type Implements IResourceDrivenBlock.ResourceType
+        Public Overridable ReadOnly Property ResourceType As Type Implements ILimitedResource.ResourceType
             Get
                 Return GetType(BacnetIPHardwareInputResource)
             End Get
@@ -205,7 +205,7 @@ Namespace Shapes.Blocks.IP
         ''' Every port is created up front in CreatePorts. UpdateContent only toggles the
         ''' program-only flags and never adds or removes ports.
         ''' </summary>
-        Public ReadOnly Property UseDynamicPortCreation As Boolean Implements IResourceDrivenContent.UseDynamicPortCreation
+        Public ReadOnly Property UseDynamicPortCreation As Boolean Implements IDynamicIOBlock.UseDynamicPortCreation
             Get
                 Return False
             End Get
@@ -547,7 +547,7 @@ Namespace Shapes.Blocks.IP
             End Set
         End Property
 
-        Public Overridable ReadOnly Property ResourceType As Type Implements IResourceDrivenBlock.ResourceType
+        Public Overridable ReadOnly Property ResourceType As Type Implements ILimitedResource.ResourceType
             Get
                 Return GetType(IPLcdScreenResource)
             End Get

@@ -223,7 +223,7 @@ Namespace Shapes.Blocks.IP
 #End Region
 
 #Region " IResourceDrivenContent interface "
-        Public Overridable ReadOnly Property ResourceType As Type Implements IResourceDrivenContent.ResourceType
+        Public Overridable ReadOnly Property ResourceType As Type Implements ILimitedResource.ResourceType
             Get
                 Return GetType(BacnetIPHardwareOutputResource)
             End Get
@@ -250,7 +250,7 @@ Namespace Shapes.Blocks.IP
         ''' The port set is fixed at construction. Resource changes only toggle program-only flags
         ''' on existing ports, never add or remove ports.
         ''' </summary>
-        Public ReadOnly Property UseDynamicPortCreation As Boolean Implements ISelfResourceManageable.UseDynamicPortCreation
+        Public ReadOnly Property UseDynamicPortCreation As Boolean Implements IDynamicIOBlock.UseDynamicPortCreation
             Get
                 Return False
             End Get

@@ -210,7 +210,7 @@ Namespace Shapes.Blocks.IP
 #End Region
 
     Public ReadOnly Property UseDynamicPortCreation As Boolean _
-      Implements IResourceDrivenContent.UseDynamicPortCreation
+      Implements IDynamicIOBlock.UseDynamicPortCreation
       Get
         ' Ports are the fixed set from CreatePorts. A resource change only switches program-only
         ' state and output formats.

@@ -106,7 +106,7 @@ Namespace Shapes.Blocks.IP
 #End Region
 
     Public ReadOnly Property UseDynamicPortCreation As Boolean _
-      Implements IResourceDrivenContent.UseDynamicPortCreation
+      Implements IDynamicIOBlock.UseDynamicPortCreation
       Get
         ' Ports are the fixed set from CreatePorts. A resource change only switches the
         ' program-only state of the triggers.

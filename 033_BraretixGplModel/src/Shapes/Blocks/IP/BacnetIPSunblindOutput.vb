@@ -398,7 +398,7 @@ Namespace Shapes.Blocks.IP
             Return shapeCopy
         End Function
 
-        Public Sub DeattachFromResource(ByVal resource As ConfigurableResource) Implements ILimitedResource.DeattachFromResource
+        Public Sub DeattachFromResource(ByVal resource As ConfigurableResource) Implements IResourceDrivenContent.DeattachFromResource
             ' The resource is released before ResetName runs; with no resource attached,
             ' ProgrammaticName returns the resource type's display name instead of the resource's
             ' own name.
@@ -454,7 +454,7 @@ Namespace Shapes.Blocks.IP
         ''' <summary>
         ''' Ports are fixed by CreatePorts and are not created from the resource.
         ''' </summary>
-        Public ReadOnly Property UseDynamicPortCreation As Boolean Implements ILimitedResource.UseDynamicPortCreation
+        Public ReadOnly Property UseDynamicPortCreation As Boolean Implements IDynamicIOBlock.UseDynamicPortCreation
             Get
                 Return False
             End Get

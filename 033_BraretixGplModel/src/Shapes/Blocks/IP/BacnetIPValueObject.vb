@@ -129,14 +129,14 @@ Namespace Shapes.Blocks.IP
       <NonSerialized()>
       Dim m_ResourceManagementEnabled As Boolean = True
 
-      Public ReadOnly Property UseDynamicPortCreation() As Boolean Implements ISelfResourceManageable.UseDynamicPortCreation
+      Public ReadOnly Property UseDynamicPortCreation() As Boolean Implements IDynamicIOBlock.UseDynamicPortCreation
          Get
             ' Ports are fixed at construction and are never created from the resource.
             Return False
          End Get
       End Property
 
-      Public MustOverride ReadOnly Property ResourceType() As System.Type Implements IResourceDrivenContent.ResourceType
+      Public MustOverride ReadOnly Property ResourceType() As System.Type Implements ILimitedResource.ResourceType
 
 #End Region ' Properties
 

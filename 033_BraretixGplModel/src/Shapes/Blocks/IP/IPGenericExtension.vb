@@ -35,7 +35,7 @@ Namespace Shapes.Blocks.IP
         ''' The constructor and CreateProperties add no ports, so a new block has none until
         ''' UpdateContent builds them from a resource.
         ''' </summary>
-        Public ReadOnly Property UseDynamicPortCreation As Boolean Implements IResourceDrivenContent.UseDynamicPortCreation
+        Public ReadOnly Property UseDynamicPortCreation As Boolean Implements IDynamicIOBlock.UseDynamicPortCreation
             Get
                 Return True
             End Get

@@ -121,11 +121,11 @@ Namespace Shapes.Blocks.IP
             Return result
         End Function
 
-        Public Sub DeattachFromResource(ByVal resource As Configuration.ConfigurableResource) Implements ISelfResourceManageable.DeattachFromResource
+        Public Sub DeattachFromResource(ByVal resource As Configuration.ConfigurableResource) Implements IResourceDrivenContent.DeattachFromResource
 
         End Sub
 
-        Public Sub UpdateContent(ByVal resource As Configuration.ConfigurableResource) Implements ISelfResourceManageable.UpdateContent
+        Public Sub UpdateContent(ByVal resource As Configuration.ConfigurableResource) Implements IResourceDrivenContent.UpdateContent
             ' Formats are applied after the ports are rebuilt, because ConfigurePortFormats reads
             ' the final OutputPorts.
             CreatePorts(DirectCast(resource, IPModbusDeviceResource))

@@ -525,7 +525,7 @@ Namespace Shapes.Blocks.IP
             End Set
         End Property
 
-        Public Overridable ReadOnly Property ResourceType() As System.Type Implements Shapes.Blocks.ISelfResourceManageable.ResourceType
+        Public Overridable ReadOnly Property ResourceType() As System.Type Implements Shapes.Blocks.ILimitedResource.ResourceType
             Get
                 Return GetType(Braretix.Gpl.Model.Configuration.IP.BacnetIPFloatingOutputResource)
             End Get
@@ -641,7 +641,7 @@ Namespace Shapes.Blocks.IP
         ''' The port set is fixed by CreatePorts. Resource changes only alter program-only flags and
         ''' formats, never which ports exist.
         ''' </summary>
-        Public ReadOnly Property UseDynamicPortCreation() As Boolean Implements Shapes.Blocks.IResourceDrivenContent.UseDynamicPortCreation
+        Public ReadOnly Property UseDynamicPortCreation() As Boolean Implements Shapes.Blocks.IDynamicIOBlock.UseDynamicPortCreation
             Get
                 Return False
             End Get
@@ -803,7 +803,7 @@ Namespace Shapes.Blocks.IP
         ''' <summary>
         ''' The argument is not consulted; the resource held by the index property is released.
         ''' </summary>
-        Public Sub DeattachFromResource(ByVal resource As Configuration.ConfigurableResource) Implements Shapes.Blocks.IResourceDrivenContent.DetachFromResource
+        Public Sub DeattachFromResource(ByVal resource As Configuration.ConfigurableResource) Implements Shapes.Blocks.IResourceDrivenContent.DeattachFromResource
             Me.IndexProperty.ReleaseResource()
         End Sub
 

@@ -371,7 +371,7 @@ Namespace Shapes.Blocks.IP
         ''' Ports come only from CreatePorts and never from the resource, so attaching a resource
         ''' only changes formats (see UpdateContent).
         ''' </summary>
-        Public ReadOnly Property UseDynamicPortCreation() As Boolean Implements IResourceDrivenContent.UseDynamicPortCreation
+        Public ReadOnly Property UseDynamicPortCreation() As Boolean Implements IDynamicIOBlock.UseDynamicPortCreation
             Get
                 Return False
             End Get

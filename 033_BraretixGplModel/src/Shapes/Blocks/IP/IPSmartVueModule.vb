@@ -108,7 +108,7 @@ Namespace Shapes.Blocks.IP
         ''' The port set is fixed by CreatePorts. UpdateContent only toggles visibility and
         ''' program-only state on existing ports, so it never adds or removes them.
         ''' </summary>
-        Public ReadOnly Property UseDynamicPortCreation() As Boolean Implements IResourceDrivenContent.UseDynamicPortCreation
+        Public ReadOnly Property UseDynamicPortCreation() As Boolean Implements IDynamicIOBlock.UseDynamicPortCreation
             Get
                 Return False
             End Get
@@ -469,7 +469,7 @@ Namespace Shapes.Blocks.IP
             Return shape
         End Function
 
-        Public Sub DeattachFromResource(ByVal resource As Configuration.ConfigurableResource) Implements ISelfResourceManageable.DeattachFromResource
+        Public Sub DeattachFromResource(ByVal resource As Configuration.ConfigurableResource) Implements IResourceDrivenContent.DeattachFromResource
 
         End Sub
 
