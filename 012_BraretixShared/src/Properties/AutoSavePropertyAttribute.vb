@@ -31,7 +31,7 @@ Namespace Properties
         ''' Default constructor
         ''' </summary>
         ''' <param name="autoSave">Indicates whether the parameter should be saved automatically</param>
-        Public Sub New(ByVal autoSave As Boolean)
+        Public Sub New(Optional ByVal autoSave As Boolean = True)
             m_AutoSave = autoSave
         End Sub
 

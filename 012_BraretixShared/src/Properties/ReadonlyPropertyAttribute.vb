@@ -33,7 +33,7 @@ Namespace Properties
         ''' Initializes a new instance of the ReadOnlyPropertyAttribute class.
         ''' </summary>
         ''' <param name="readOnly">The ReadOnly flag.</param>
-        Public Sub New(ByVal [readOnly] As Boolean)
+        Public Sub New(Optional ByVal [readOnly] As Boolean = True)
             ' The flag is fixed at construction; there is no parameterless form, so every use
             ' states True or False.
             Me.m_ReadOnly = [readOnly]

@@ -37,7 +37,7 @@ Namespace Properties
         ''' Initializes a new instance of the ValueRepresentationAttribute class.
         ''' </summary>
         ''' <param name="representation">The value representation.</param>
-        Public Sub New(ByVal representation As ValueRepresentation)
+        Public Sub New(Optional ByVal representation As ValueRepresentation = ValueRepresentation.AsNumeric)
             ' The value is stored as given and fixed afterwards; it is not checked to be a named
             ' member of ValueRepresentation.
             Me.m_Representation = representation

@@ -37,7 +37,7 @@ Namespace Properties
         ''' Initializes a new instance of the XmlRepresentationAttribute class.
         ''' </summary>
         ''' <param name="representation">The XML representation.</param>
-        Public Sub New(ByVal representation As XmlRepresentation)
+        Public Sub New(Optional ByVal representation As XmlRepresentation = XmlRepresentation.AsElement)
             ' Any XmlRepresentation value is stored as given, including one that is not a named
             ' member; it is fixed once constructed.
             Me.m_Representation = representation

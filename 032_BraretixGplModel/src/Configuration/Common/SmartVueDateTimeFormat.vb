@@ -34,5 +34,7 @@ Namespace Configuration.Common
         <Description("Date")>
         [Date]
 
+        <Description("Date, hours and minutes")>
+        DateHoursMinutes
     End Enum
 End Namespace

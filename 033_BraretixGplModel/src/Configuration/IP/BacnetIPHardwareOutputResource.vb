@@ -208,7 +208,7 @@ Namespace Configuration.IP
 
         <Category("BACnet Properties")>
         <DisplayName("Object unit")>
-        <DefaultValue(EngineeringUnits.NoUnit)>
+        <DefaultValue(EngineeringUnits.NoUnits)>
         <ValueRepresentation(Braretix.Shared.Properties.ValueRepresentation.AsNumeric)>
         <[Shared].Properties.XmlElementName("Units")>
         <Operational(False)>

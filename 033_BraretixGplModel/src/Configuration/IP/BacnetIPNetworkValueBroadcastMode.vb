@@ -6,5 +6,6 @@ Namespace Configuration.IP
 		None = 0
 		Local = 1
 		[Global] = 2
+		Network = 3
 	End Enum
 End Namespace

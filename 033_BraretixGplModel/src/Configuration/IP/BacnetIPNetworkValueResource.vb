@@ -369,13 +369,13 @@ Public Class BacnetIPNetworkValueResource
         End Get
     End Property
 
-    Public ReadOnly Property ControllerSpecificProperty As GenericProperty(Of Boolean) Implements IControllerSpecificObjectPropertyProvider.ControllerSpecificProperty
+    Public ReadOnly Property ControllerSpecificProperty As GenericProperty(Of Boolean) Implements IControllerSpecificConfigurable.ControllerSpecificProperty
         Get
             Return ControllerSpecific
         End Get
     End Property
 
-    Public ReadOnly Property ControllerSpecificEnabled As Boolean Implements IControllerSpecificObjectPropertyProvider.ControllerSpecificEnabled
+    Public ReadOnly Property ControllerSpecificEnabled As Boolean Implements IControllerSpecificConfigurable.ControllerSpecificEnabled
         Get
             Return ControllerSpecific.Value
         End Get

@@ -65,7 +65,7 @@ Namespace Configuration.IP
 #Region " IBacnetIPSmartVueObjectResource "
 
         <Browsable(False)>
-        <DefaultValue(SmartVueInputType.Temperature)>
+        <DefaultValue(SmartVueInputType.SpaceTemp)>
         <ValueRepresentation(ValueRepresentation.Strict)>
         Public ReadOnly Property InputType As GenericProperty(Of SmartVueInputType)
             Get
@@ -328,7 +328,7 @@ Namespace Configuration.IP
             If (Me.ObjectUnit.Value = EngineeringUnits.NoUnits) Then
                 ' For consistence sake, set the units according to
                 ' the project unit system.
-                If Me.InputType.Value = SmartVueInputType.Temperature OrElse Me.InputType.Value = SmartVueInputType.CO2 Then
+                If Me.InputType.Value = SmartVueInputType.SpaceTemp OrElse Me.InputType.Value = SmartVueInputType.CO2 Then
                     ' Metric gives Celsius; any other system gives Fahrenheit.
                     Dim defaultUnit As EngineeringUnits = If(Me.Project.MeasurementSystem = MeasurementSystem.Metric, EngineeringUnits.DegreesCelsius, EngineeringUnits.DegreesFahrenheit)
                     Me.ObjectUnit.Value = defaultUnit
@@ -422,7 +422,7 @@ Namespace Configuration.IP
                 Case e.RootEvent.Property Is InputType
                     ' Synchronize the AI/AV Unit/Range according to the measurement system.
                     Select Case InputType.Value
-                        Case SmartVueInputType.Temperature
+                        Case SmartVueInputType.SpaceTemp
                             ' Without a project, the temperature unit is left as it was.
                             If Project IsNot Nothing Then
                                 ObjectUnit.Value = If(Project.MeasurementSystem = MeasurementSystem.Metric, EngineeringUnits.DegreesCelsius, EngineeringUnits.DegreesFahrenheit)
@@ -505,7 +505,7 @@ Namespace Configuration.IP
             MyBase.ChangeMeasurementSystem(newSystem)
             ' Only temperature follows the measurement system; other input types keep their units.
             Select Case Me.InputType.Value
-                Case SmartVueInputType.Temperature
+                Case SmartVueInputType.SpaceTemp
                     ' IIf evaluates both branches and returns Object, hence the CInt back to the
                     ' enum value.
                     Dim nextUnit As EngineeringUnits = CInt(IIf(newSystem = MeasurementSystem.Metric, EngineeringUnits.DegreesCelsius, EngineeringUnits.DegreesFahrenheit))

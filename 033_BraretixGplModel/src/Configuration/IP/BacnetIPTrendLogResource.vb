@@ -301,7 +301,7 @@ Namespace Configuration.IP
         ''' <summary>
         ''' Needed by the runtime serializer to rebuild the resource.
         ''' </summary>
-        Protected Sub New(ByVal info As Runtime.Serialization.SerializationInfo, ByVal context As Runtime.Serialization.StreamingContext)
+        Protected Sub New(ByVal info As System.Runtime.Serialization.SerializationInfo, ByVal context As System.Runtime.Serialization.StreamingContext)
             MyBase.New(info, context)
         End Sub
 
@@ -364,7 +364,7 @@ Namespace Configuration.IP
             Save()
         End Sub
 
-        Protected Overrides Sub OnDeserializationProcessCompleted(context As Serialization.DeserializationStreamingContext)
+        Protected Overrides Sub OnDeserializationProcessCompleted(context As [Shared].Serialization.DeserializationStreamingContext)
             ' We need to update the configuration attributes because it's the device factory responsibility to populate
             ' the valid properties for a resource and user can change them later in the configurator
             UpdateConfigurationAttributes()

@@ -61,7 +61,7 @@ Public Class IPLcdScreenResource
     End Property
 
     <Category(AboutScreenCategory)> _
-    <DefaultValue(LcdScreenAboutPageDisplayStyle.ImageCenteredTextBelow)> _
+    <DefaultValue(LcdScreenAboutPageDisplayStyle.ImageAndText)> _
     <DisplayName("Screen style")> _
     <XmlElementPath(AboutScreenXmlPath)> _
     <XmlVisible(False)> _
@@ -291,7 +291,7 @@ Public Class IPLcdScreenResource
         End If
     End Sub
 
-    Protected Overrides Sub OnResourcePropertyChanged(ByVal e As Braretix.Gpl.Model.ResourcePropertyChangedEventArgs)
+    Protected Overrides Sub OnResourcePropertyChanged(ByVal e As Braretix.Gpl.Model.Configuration.ResourcePropertyChangedEventArgs)
         If e.RootEvent.Property Is Users AndAlso e.RootEvent.ValueChanged Then
             If e.RootEvent.OldValue IsNot Nothing Then
                 UnregisterUsersCollection(CType(e.RootEvent.OldValue, ObjectPropertyContainerCollection(Of LcdScreenUserInfo)))
@@ -317,8 +317,8 @@ Public Class IPLcdScreenResource
                 m_ManualChange = True
                 If e.Property Is AboutScreenStyle Then
                     AboutImagePadding.AddAttribute(New OperationalAttribute(AboutScreenStyle.Value <> LcdScreenAboutPageDisplayStyle.TextLeftImageRight, PropertyOperationState.Designer))
-                    AboutScreenLines.AddAttribute(New OperationalAttribute(AboutScreenStyle.Value <> LcdScreenAboutPageDisplayStyle.ImageCenteredTextBelow, PropertyOperationState.Validity))
-                    AboutScreenLines.AddAttribute(New XmlVisibleAttribute(AboutScreenStyle.Value <> LcdScreenAboutPageDisplayStyle.ImageCenteredTextBelow))
+                    AboutScreenLines.AddAttribute(New OperationalAttribute(AboutScreenStyle.Value <> LcdScreenAboutPageDisplayStyle.ImageAndText, PropertyOperationState.Validity))
+                    AboutScreenLines.AddAttribute(New XmlVisibleAttribute(AboutScreenStyle.Value <> LcdScreenAboutPageDisplayStyle.ImageAndText))
                 ElseIf e.Property Is Languages Then
                     RefreshDefaultLanguages()
                     RefreshAvailableLanguages()

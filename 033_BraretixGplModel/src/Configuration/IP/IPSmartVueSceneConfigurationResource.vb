@@ -62,14 +62,14 @@ Namespace Configuration.IP
             End Get
         End Property
 
-        <DefaultValue(SmartVueTimeFormat.T12Hours), DisplayName("Time format")>
+        <DefaultValue(SmartVueTimeFormat.Time12h), DisplayName("Time format")>
         Public Overridable ReadOnly Property TimeFormat As GenericProperty(Of SmartVueTimeFormat)
             Get
                 Return CType(Properties("TimeFormat"), GenericProperty(Of SmartVueTimeFormat))
             End Get
         End Property
 
-        <DefaultValue(SmartVueDateFormat.DdMmYyyy), DisplayName("Date format")>
+        <DefaultValue(SmartVueDateFormat.DayAndMonth), DisplayName("Date format")>
         Public Overridable ReadOnly Property DateFormat As GenericProperty(Of SmartVueDateFormat)
             Get
                 Return CType(Properties("DateFormat"), GenericProperty(Of SmartVueDateFormat))

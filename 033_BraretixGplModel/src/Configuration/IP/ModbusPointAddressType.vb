@@ -20,5 +20,9 @@ Namespace Configuration.IP
         ''' </summary>
         <Description("Modbus")> Modbus = 2
 
+        ''' <summary>
+        ''' Address of point is expressed in IEC 61131 notation.
+        ''' </summary>
+        <Description("IEC 61131")> IEC61131 = 3
     End Enum
 End Namespace

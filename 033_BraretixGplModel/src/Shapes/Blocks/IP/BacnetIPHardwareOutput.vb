@@ -205,7 +205,7 @@ Namespace Shapes.Blocks.IP
         End Property
 
 #Region " ILimitedResource interface "
-        Public ReadOnly Property IndexProperty As LimitedResourceProperty
+        Public ReadOnly Property IndexProperty As LimitedResourceProperty Implements ILimitedResource.IndexProperty
             Get
                 ' The key "Index" must match the name given in CreateProperties.
                 Return CType(Me.Properties("Index"), LimitedResourceProperty)

@@ -11,7 +11,7 @@ Namespace Shapes.Blocks.IP
     ''' </summary>
     <Serializable()>
     <SinglePlatformRequirement("IP.Bacnet")>
-    <ContextualHelp(HelpKeywords.Sht10IOListing_NotificationClass)>
+    <ContextualHelp(ContextualHelpId.Sht10IOListing_NotificationClass)>
     Public Class BacnetIPNotificationClass
         Inherits Block
         Implements ISelfResourceManageable

@@ -317,7 +317,7 @@ Namespace Shapes.Blocks.IP
     ''' <summary>
     ''' Always False, because the port set is fixed by CreatePorts.
     ''' </summary>
-    Public ReadOnly Property UseDynamicPortCreation As Boolean
+    Public ReadOnly Property UseDynamicPortCreation As Boolean Implements IDynamicIOBlock.UseDynamicPortCreation
       Get
         Return False
       End Get

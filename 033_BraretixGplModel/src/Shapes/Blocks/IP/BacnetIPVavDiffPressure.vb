@@ -7,7 +7,7 @@ Namespace Shapes.Blocks.IP
     <Serializable>
     <SinglePlatformRequirement("IP")>
     <SinglePlatformRequirement("Template:VavDiffPressure") _
-    , ContextualHelp(ContextualHelpIndexes.BacnetIPVavDiffPressure)> _
+    , ContextualHelp(ContextualHelpId.BacnetIPVavDiffPressure)> _
     Public Class BacnetIPVavDiffPressure
         Inherits Block
         Implements Configuration.IP.IBacnetIPObject
@@ -49,7 +49,7 @@ Namespace Shapes.Blocks.IP
                 IndexProperty.Value = Value
             End Set
         End Property
-        Public ReadOnly Property IndexProperty() As Shapes.LimitedResourceProperty
+        Public ReadOnly Property IndexProperty() As Shapes.LimitedResourceProperty Implements ILimitedResource.IndexProperty
             Get
                 Return Properties("Index")
             End Get
@@ -140,7 +140,7 @@ Namespace Shapes.Blocks.IP
 
     <Serializable>
     <SinglePlatformRequirement("IP")> _
-    <ContextualHelp(ContextualHelpIndexes.BacnetIPFlowCalculation)> _
+    <ContextualHelp(ContextualHelpId.BacnetIPFlowCalculation)> _
     Public Class BacnetIPFlowCalculation
         Inherits CompositeBlock
 

@@ -6,7 +6,7 @@ Namespace Shapes.Blocks.IP
     ''' <summary>
     ''' Generic analog value. It adds a hidden AlarmSetpoint input to the base value-object ports.
     ''' </summary>
-    <SinglePlatformRequirement("IP.Bacnet"), ContextualHelpAttribute(DocID.GenericBacnetIPAnalogValue), Serializable()>
+    <SinglePlatformRequirement("IP.Bacnet"), ContextualHelpAttribute(ContextualHelpId.GenericBacnetIPAnalogValue), Serializable()>
     Public Class GenericBacnetIPAnalogValue
         Inherits GenericBacnetIPValueObject
 

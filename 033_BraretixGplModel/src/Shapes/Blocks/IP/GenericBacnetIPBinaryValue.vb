@@ -9,7 +9,7 @@ Namespace Shapes.Blocks.IP
     ''' Generic binary value. It adds alarm and reset inputs and elapsed-time and state-count
     ''' outputs to the base value-object ports, all hidden at first.
     ''' </summary>
-    <SinglePlatformRequirement("IP.Bacnet"), ContextualHelpAttribute(DocID.GenericBacnetIPBinaryValue), Serializable()>
+    <SinglePlatformRequirement("IP.Bacnet"), ContextualHelpAttribute(ContextualHelpId.GenericBacnetIPBinaryValue), Serializable()>
     Public Class GenericBacnetIPBinaryValue
         Inherits GenericBacnetIPValueObject
 

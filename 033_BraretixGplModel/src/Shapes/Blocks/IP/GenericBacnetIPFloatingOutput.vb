@@ -8,7 +8,7 @@ Namespace Shapes.Blocks.IP
     ''' Generic floating output. Both constructors call CreatePorts, so the fixed port set exists
     ''' whether the block is new or loaded from a file.
     ''' </summary>
-    <SinglePlatformRequirement("IP.Bacnet"), ContextualHelpAttribute(DocID.GenericBacnetIPFloatingOutput), Serializable()>
+    <SinglePlatformRequirement("IP.Bacnet"), ContextualHelpAttribute(ContextualHelpId.GenericBacnetIPFloatingOutput), Serializable()>
     Public Class GenericBacnetIPFloatingOutput
         Inherits Block
         Implements IGenericBlock

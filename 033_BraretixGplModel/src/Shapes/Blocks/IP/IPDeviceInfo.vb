@@ -11,7 +11,7 @@ Namespace Shapes.Blocks.IP
     ''' </summary>
     <Serializable()>
     <SinglePlatformRequirement("IP.Bacnet")>
-    <ContextualHelp(HelpKeywords.FbToIp)>
+    <ContextualHelp(ContextualHelpId.FbToIp)>
     Public Class IPDeviceInfo
         Inherits CollapsibleBlock
 

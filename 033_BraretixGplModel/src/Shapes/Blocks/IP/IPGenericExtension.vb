@@ -13,7 +13,7 @@ Namespace Shapes.Blocks.IP
     ''' Diagram block for a generic extension. It has no fixed ports: UpdateContent rebuilds them
     ''' from the extension definition that the Index resource points to.
     ''' </summary>
-    <System.SerializableAttribute(), SinglePlatformRequirement("IP"), ContextualHelpAttribute(DocID.GenericModbusExtension), SinglePlatformRequirementAttribute("Template:GenericExtension")>
+    <System.SerializableAttribute(), SinglePlatformRequirement("IP"), ContextualHelpAttribute(ContextualHelpId.GenericModbusExtension), SinglePlatformRequirementAttribute("Template:GenericExtension")>
     Public Class IPGenericExtension
         Inherits Block
         Implements ISelfResourceManageable, ILimitedResource, IResourceDrivenContent, IMeasurementConvertible

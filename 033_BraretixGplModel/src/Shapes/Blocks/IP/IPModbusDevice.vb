@@ -97,7 +97,7 @@ Namespace Shapes.Blocks.IP
             End Get
         End Property
 
-        Public ReadOnly Property UseDynamicPortCreation As Boolean
+        Public ReadOnly Property UseDynamicPortCreation As Boolean Implements IDynamicIOBlock.UseDynamicPortCreation
             Get
                 Return True
             End Get

@@ -848,7 +848,7 @@ Namespace Shapes.Blocks.IP
             End If
         End Sub
 
-        Private Sub ChangeCloseOpenOutputResourceFormat(ByVal resource As Braretix.Gpl.Model.Configuration.IP.BacnetIPFloatingOutputResource, ByVal isCloseOutput As Boolean, ByVal newFormat As Shapes.Formats.PortFormat)
+        Private Sub ChangeCloseOpenOutputResourceFormat(ByVal resource As Braretix.Gpl.Model.Configuration.IP.BacnetIPFloatingOutputResource, ByVal isCloseOutput As Boolean, ByVal newFormat As Shapes.Blocks.PortFormat)
 
             ' The -1 check applies only to the side being changed. For example, with isCloseOutput
             ' True and CloseOutput -1 nothing happens, even when OpenOutput is set. With

@@ -505,7 +505,7 @@ Namespace Shapes.Blocks.IP
         ''' Maps a port to its output number, 0 to 16, or to -1 if the port has none. The port must
         ''' not be Nothing, since its Name is read first.
         ''' </summary>
-        Public Function GetOutputNumberFromPort(ByVal port As Braretix.Gpl.Model.Shapes.IPort) As Integer
+        Public Function GetOutputNumberFromPort(ByVal port As Braretix.Gpl.Model.Shapes.Blocks.IPort) As Integer
             ' Matching is by case-insensitive prefix, so companion ports share the number of their
             ' main value. For example, SensorSpaceTempFault and SensorSpaceTempReliability give 0,
             ' and RemoteSetpointUpdate gives 4. A new port whose name starts with one of these

@@ -71,7 +71,7 @@ Namespace Shapes.Blocks.IP
         ''' The index property.
         ''' </value>
         <Browsable(False)>
-        Public ReadOnly Property IndexProperty As LimitedResourceProperty
+        Public ReadOnly Property IndexProperty As LimitedResourceProperty Implements ILimitedResource.IndexProperty
             Get
                 ' The key must match the name used in CreateProperties, or the lookup finds no
                 ' property.
@@ -86,7 +86,7 @@ Namespace Shapes.Blocks.IP
         ''' The index of the module.
         ''' </value>
         <Browsable(False)>
-        Public Property Index() As Integer
+        Public Property Index() As Integer Implements ILimitedResource.Index
             Get
                 Return CInt(IndexProperty.Value)
             End Get

@@ -68,7 +68,7 @@ Namespace Shapes.Blocks.IP
             End Get
         End Property
 
-        Public Overloads ReadOnly Property IndexProperty() As LimitedResourceProperty
+        Public Overloads ReadOnly Property IndexProperty() As LimitedResourceProperty Implements ILimitedResource.IndexProperty
             Get
                 Return CType(Me.Properties.Item("Index"), LimitedResourceProperty)
             End Get

@@ -85,7 +85,7 @@ Namespace Shapes.Blocks.IP
 		''' Id of the Index <see cref="ShapeProperty">property</see>.
 		''' </summary>
 		<Browsable(False)>
-		Public ReadOnly Property IndexProperty As LimitedResourceProperty
+		Public ReadOnly Property IndexProperty As LimitedResourceProperty Implements ILimitedResource.IndexProperty
 			Get
 				' The key must match the name registered in CreateProperties.
 				Return DirectCast(Me.Properties.Item("ModuleIndex"), LimitedResourceProperty)
@@ -97,7 +97,7 @@ Namespace Shapes.Blocks.IP
 		''' </summary>
 		''' <value>The index of the module from the <see cref="IPSmartVueModuleResource">SmartVue Module resource</see>.</value>
 		<Browsable(False)>
-		Public Property Index As Integer
+		Public Property Index As Integer Implements ILimitedResource.Index
 			Get
 				Return CInt(Me.IndexProperty.Value)
 			End Get
