@@ -54,7 +54,15 @@ Namespace Properties
         End Property
 
         Public Sub SetOwner(ByVal owner As Object)
+            Dim oldOwner As Object = m_Owner
             m_Owner = owner
+            If oldOwner IsNot owner Then OnOwnerChanged(oldOwner, owner)
+        End Sub
+
+        ''' <summary>
+        ''' Called by SetOwner when the owner changes.
+        ''' </summary>
+        Protected Overridable Sub OnOwnerChanged(ByVal oldOwner As Object, ByVal newOwner As Object)
         End Sub
 
 #Region " ICustomTypeDescriptor "
