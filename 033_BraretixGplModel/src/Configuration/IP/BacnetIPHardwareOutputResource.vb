@@ -764,7 +764,7 @@ Namespace Configuration.IP
                 Select Case SignalType.Value
                     Case BacnetIPOutputSignalType.Unassigned
                         BroadcastMode.Value = BacnetIPNetworkValueBroadcastMode.None
-                        ObjectUnit.Value = EngineeringUnits.NoUnit
+                        ObjectUnit.Value = EngineeringUnits.NoUnits
                         ResourceFormat = Nothing
                     Case BacnetIPOutputSignalType.Analog0To20Milliamps
                         Minimum.Value = 0
@@ -793,7 +793,7 @@ Namespace Configuration.IP
                         Maximum.Value = 10
                         MinimumOnTime.Value = 0
                         MinimumOffTime.Value = 0
-                        ObjectUnit.Value = EngineeringUnits.NoUnit
+                        ObjectUnit.Value = EngineeringUnits.NoUnits
                         DuoUseTriac.Value = (duoMode = BacnetIPDigitalOutputDuoMode.Select24V)
                         ' An existing BooleanFormat is kept so user-defined state texts survive
                         ' switching between Digital and Floating. Only a missing or non-boolean
@@ -804,7 +804,7 @@ Namespace Configuration.IP
                     Case BacnetIPOutputSignalType.Floating
                         MinimumOnTime.Value = 0
                         MinimumOffTime.Value = 0
-                        ObjectUnit.Value = EngineeringUnits.NoUnit
+                        ObjectUnit.Value = EngineeringUnits.NoUnits
                         DuoUseTriac.Value = (duoMode = BacnetIPDigitalOutputDuoMode.Select24V)
                         If ResourceFormat Is Nothing OrElse TypeOf ResourceFormat IsNot BooleanFormat Then
                             ResourceFormat = New BooleanFormat()
@@ -833,7 +833,7 @@ Namespace Configuration.IP
             End If
 
             ' CovIncrement is expressed in the object unit. NoUnit leaves it without base units.
-            If ObjectUnit.Value = EngineeringUnits.NoUnit Then
+            If ObjectUnit.Value = EngineeringUnits.NoUnits Then
                 CovIncrement.SetBaseUnits(Nothing)
             Else
                 CovIncrement.SetBaseUnits(UnitsManager.GetUnit(ObjectUnit.Value))
@@ -854,7 +854,7 @@ Namespace Configuration.IP
                         If TypeOf ResourceFormat Is EngineeringUnitsFormat Then
                             ObjectUnit.Value = CType(ResourceFormat, EngineeringUnitsFormat).Units.Id
                         Else
-                            ObjectUnit.Value = EngineeringUnits.NoUnit
+                            ObjectUnit.Value = EngineeringUnits.NoUnits
                         End If
                 End Select
             End If

@@ -191,7 +191,7 @@ Browsable(False)>
       End If
 
       'Creates Associated input resource who doesn't exist for the assigned input type
-      For Each inputType In {SmartVueInputType.OnOff, SmartVueInputType.Motion, SmartVueInputType.LightFlow, SmartVueInputType.Temperature}
+      For Each inputType In {SmartVueInputType.OnOff, SmartVueInputType.Motion, SmartVueInputType.LightFlow, SmartVueInputType.SpaceTemp}
         ' With autoCreate set, every supported type that has no object yet gets one. Leftover
         ' objects of unsupported types are found and deleted.
         Dim inputResource As BacnetIPSmartVueObjectResource = GetInputResource(inputType, True)
@@ -309,14 +309,14 @@ Browsable(False)>
       If e.Property Is Me.BindingsXml Then
         Me.UpdateRegisterBindings()
       ElseIf e.Property Is Me.ModelType AndAlso Not Me.InDeserializationProcess Then
-        For Each inputType In {SmartVueInputType.OnOff, SmartVueInputType.Motion, SmartVueInputType.LightFlow, SmartVueInputType.Temperature}
+        For Each inputType In {SmartVueInputType.OnOff, SmartVueInputType.Motion, SmartVueInputType.LightFlow, SmartVueInputType.SpaceTemp}
           Dim inputResource As BacnetIPSmartVueObjectResource = GetInputResource(inputType, True)
           If Not SupportsInputType(inputType) AndAlso inputResource IsNot Nothing Then
             inputResource.Delete()
           End If
         Next
       ElseIf e.Property Is Me.ObjectName AndAlso Not Me.InDeserializationProcess Then
-        For Each inputType In {SmartVueInputType.OnOff, SmartVueInputType.Motion, SmartVueInputType.LightFlow, SmartVueInputType.Temperature}
+        For Each inputType In {SmartVueInputType.OnOff, SmartVueInputType.Motion, SmartVueInputType.LightFlow, SmartVueInputType.SpaceTemp}
           Dim inputResource As BacnetIPSmartVueObjectResource = GetInputResource(inputType, True)
           ' Only names that still begin with the old module name get the new prefix, so an object
           ' the user renamed keeps its name. For example, with old "Room1" and new "Lobby", "Room1
@@ -342,7 +342,7 @@ Browsable(False)>
 
     Public Function GetObjectIdentifier(inputType As SmartVueInputType) As Network.Data.Bacnet.ObjectIdentifier
       Dim instanceId As Integer = Me.GetObjectInstanceId(inputType)
-      Dim objectType As Network.Data.Bacnet.ObjectType = If(inputType = SmartVueInputType.Temperature, Network.Data.Bacnet.ObjectType.BinaryInput, Network.Data.Bacnet.ObjectType.AnalogInput)
+      Dim objectType As Network.Data.Bacnet.ObjectType = If(inputType = SmartVueInputType.SpaceTemp, Network.Data.Bacnet.ObjectType.BinaryInput, Network.Data.Bacnet.ObjectType.AnalogInput)
 
       Return New Network.Data.Bacnet.ObjectIdentifier(objectType, instanceId)
     End Function

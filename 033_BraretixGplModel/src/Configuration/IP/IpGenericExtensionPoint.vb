@@ -299,7 +299,7 @@ Namespace Configuration.IP
         ''' </summary>
         Public Function GetPointUnit() As EngineeringUnits
             'Default Engineering Unit is NoUnits
-            Dim uni = EngineeringUnits.NoUnit
+            Dim uni = EngineeringUnits.NoUnits
             Dim siUnit = -1
             Dim genericExtRegInfo = GetGenericExtensionRegisterInfo()
             ' Register info takes precedence, and bitfield info is used only when no register

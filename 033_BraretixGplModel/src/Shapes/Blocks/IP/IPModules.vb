@@ -123,14 +123,14 @@ Namespace Shapes.Blocks.IP
             Me.Width = 132
 
             Me.CreatePorts()
-            Me.OutOfServiceOutput.Format = New Shapes.Formats.BooleanFormat()
-            Me.FaultOutput.Format = New Shapes.Formats.BooleanFormat()
+            Me.OutOfServiceOutput.Format = New Shapes.Blocks.BooleanFormat()
+            Me.FaultOutput.Format = New Shapes.Blocks.BooleanFormat()
 
             ' Priority is shown with the standard BACnet priority enumeration. The other hidden
             ' status outputs are Boolean.
             Me.PriorityOutput.Format = CustomEnumerations.GeneralEnumerationManager.Instance.GetEnumerationFormat("Bacnet.Standard.Priority")
-            Me.UpdateOutput.Format = New Shapes.Formats.BooleanFormat()
-            Me.InAlarmOutput.Format = New Shapes.Formats.BooleanFormat()
+            Me.UpdateOutput.Format = New Shapes.Blocks.BooleanFormat()
+            Me.InAlarmOutput.Format = New Shapes.Blocks.BooleanFormat()
         End Sub
 
         ''' <summary>
@@ -153,19 +153,19 @@ Namespace Shapes.Blocks.IP
         ''' properties above, which index the collections by name.
         ''' </summary>
         Protected Overridable Sub CreatePorts()
-            Me.InputPorts.Add(New InputPort(Me, "Number", Shapes.PortType.Signal, True))
-            Me.InputPorts.Add(New InputPort(Me, "Input", Shapes.PortType.Signal, False, 3))
-            Me.InputPorts.Add(New InputPort(Me, "Priority", Shapes.PortType.Signal))
-            Me.InputPorts.Add(New InputPort(Me, "TriggerBroadcast", Shapes.PortType.Signal))
-            Me.InputPorts.Add(New InputPort(Me, "TriggerTrendLog", Shapes.PortType.Signal))
-            Me.InputPorts.Add(New InputPort(Me, "AlarmInhibit", Shapes.PortType.Signal, False, 10))
+            Me.InputPorts.Add(New InputPort(Me, "Number", Shapes.Blocks.PortType.Signal, True))
+            Me.InputPorts.Add(New InputPort(Me, "Input", Shapes.Blocks.PortType.Signal, False, 3))
+            Me.InputPorts.Add(New InputPort(Me, "Priority", Shapes.Blocks.PortType.Signal))
+            Me.InputPorts.Add(New InputPort(Me, "TriggerBroadcast", Shapes.Blocks.PortType.Signal))
+            Me.InputPorts.Add(New InputPort(Me, "TriggerTrendLog", Shapes.Blocks.PortType.Signal))
+            Me.InputPorts.Add(New InputPort(Me, "AlarmInhibit", Shapes.Blocks.PortType.Signal, False, 10))
 
-            Me.OutputPorts.Add(New OutputPort(Me, "Output", Shapes.PortType.Signal))
-            Me.OutputPorts.Add(New OutputPort(Me, "OutOfService", Shapes.PortType.Signal))
-            Me.OutputPorts.Add(New OutputPort(Me, "Fault", Shapes.PortType.Signal))
-            Me.OutputPorts.Add(New OutputPort(Me, "Priority", Shapes.PortType.Signal))
-            Me.OutputPorts.Add(New OutputPort(Me, "Update", Shapes.PortType.Signal))
-            Me.OutputPorts.Add(New OutputPort(Me, "InAlarm", Shapes.PortType.Signal))
+            Me.OutputPorts.Add(New OutputPort(Me, "Output", Shapes.Blocks.PortType.Signal))
+            Me.OutputPorts.Add(New OutputPort(Me, "OutOfService", Shapes.Blocks.PortType.Signal))
+            Me.OutputPorts.Add(New OutputPort(Me, "Fault", Shapes.Blocks.PortType.Signal))
+            Me.OutputPorts.Add(New OutputPort(Me, "Priority", Shapes.Blocks.PortType.Signal))
+            Me.OutputPorts.Add(New OutputPort(Me, "Update", Shapes.Blocks.PortType.Signal))
+            Me.OutputPorts.Add(New OutputPort(Me, "InAlarm", Shapes.Blocks.PortType.Signal))
 
             ' Number and Priority are marked as dependency-only.
             DirectCast(Me.NumberInput.Configuration, InputPortConfiguration).DependencyOnly = True
@@ -399,7 +399,7 @@ Namespace Shapes.Blocks.IP
             ' The Update format can only be set after CreatePorts has added the Update port.
             Me.CreatePorts()
             Me.Width = 156
-            Me.UpdateOutput.Format = New Shapes.Formats.BooleanFormat
+            Me.UpdateOutput.Format = New Shapes.Blocks.BooleanFormat
         End Sub
 
         ''' <summary>
@@ -692,17 +692,17 @@ Namespace Shapes.Blocks.IP
             ' Ports are created before any format is assigned, because the formats are set through
             ' name lookups.
             Me.CreatePorts()
-            Me.OpenStateOutput.Format = New Shapes.Formats.BooleanFormat()
-            Me.CloseStateOutput.Format = New Shapes.Formats.BooleanFormat()
+            Me.OpenStateOutput.Format = New Shapes.Blocks.BooleanFormat()
+            Me.CloseStateOutput.Format = New Shapes.Blocks.BooleanFormat()
 
             ' Both sides use the same override switch enumeration and a percentage unit for the
             ' potentiometer.
             Me.OpenOverrideSwitch.Format = CustomEnumerations.GeneralEnumerationManager.Instance.GetEnumerationFormat("Bacnet.Controllers.OverrideSwitch")
             Me.OpenOverridePotentiometer.Format = New Shapes.Formats.EngineeringUnitsFormat(Network.Data.Units.UnitsManager.GetUnit(Network.Data.Units.EngineeringUnits.Percentage))
-            Me.OpenEffectiveOutput.Format = New Shapes.Formats.BooleanFormat()
+            Me.OpenEffectiveOutput.Format = New Shapes.Blocks.BooleanFormat()
             Me.CloseOverrideSwitch.Format = CustomEnumerations.GeneralEnumerationManager.Instance.GetEnumerationFormat("Bacnet.Controllers.OverrideSwitch")
             Me.CloseOverridePotentiometer.Format = New Shapes.Formats.EngineeringUnitsFormat(Network.Data.Units.UnitsManager.GetUnit(Network.Data.Units.EngineeringUnits.Percentage))
-            Me.CloseEffectiveOutput.Format = New Shapes.Formats.BooleanFormat()
+            Me.CloseEffectiveOutput.Format = New Shapes.Blocks.BooleanFormat()
 
             Me.OpenPriorityOutput.Format = CustomEnumerations.GeneralEnumerationManager.Instance.GetEnumerationFormat("Bacnet.Standard.Priority")
             Me.ClosePriorityOutput.Format = CustomEnumerations.GeneralEnumerationManager.Instance.GetEnumerationFormat("Bacnet.Standard.Priority")
@@ -740,20 +740,20 @@ Namespace Shapes.Blocks.IP
         ''' </summary>
         Private Sub CreatePorts()
 
-            Me.InputPorts.Add(New InputPort(Me, "Position", Shapes.PortType.Signal, False))
-            Me.InputPorts.Add(New InputPort(Me, "Priority", Shapes.PortType.Signal, False, 1))
-            Me.OutputPorts.Add(New OutputPort(Me, "Position", Shapes.PortType.Signal, False))
-            Me.OutputPorts.Add(New OutputPort(Me, "Number", Shapes.PortType.Signal, False))
-            Me.OutputPorts.Add(New OutputPort(Me, "Close", Shapes.PortType.Signal, False))
-            Me.OutputPorts.Add(New OutputPort(Me, "Open", Shapes.PortType.Signal, False))
-            Me.OutputPorts.Add(New OutputPort(Me, "ClosePriority", Shapes.PortType.Signal))
-            Me.OutputPorts.Add(New OutputPort(Me, "OpenPriority", Shapes.PortType.Signal))
-            Me.OutputPorts.Add(New OutputPort(Me, "CloseOverrideSwitch", Shapes.PortType.Signal))
-            Me.OutputPorts.Add(New OutputPort(Me, "CloseOverridePotentiometer", Shapes.PortType.Signal))
-            Me.OutputPorts.Add(New OutputPort(Me, "CloseEffectiveOutput", Shapes.PortType.Signal))
-            Me.OutputPorts.Add(New OutputPort(Me, "OpenOverrideSwitch", Shapes.PortType.Signal))
-            Me.OutputPorts.Add(New OutputPort(Me, "OpenOverridePotentiometer", Shapes.PortType.Signal))
-            Me.OutputPorts.Add(New OutputPort(Me, "OpenEffectiveOutput", Shapes.PortType.Signal))
+            Me.InputPorts.Add(New InputPort(Me, "Position", Shapes.Blocks.PortType.Signal, False))
+            Me.InputPorts.Add(New InputPort(Me, "Priority", Shapes.Blocks.PortType.Signal, False, 1))
+            Me.OutputPorts.Add(New OutputPort(Me, "Position", Shapes.Blocks.PortType.Signal, False))
+            Me.OutputPorts.Add(New OutputPort(Me, "Number", Shapes.Blocks.PortType.Signal, False))
+            Me.OutputPorts.Add(New OutputPort(Me, "Close", Shapes.Blocks.PortType.Signal, False))
+            Me.OutputPorts.Add(New OutputPort(Me, "Open", Shapes.Blocks.PortType.Signal, False))
+            Me.OutputPorts.Add(New OutputPort(Me, "ClosePriority", Shapes.Blocks.PortType.Signal))
+            Me.OutputPorts.Add(New OutputPort(Me, "OpenPriority", Shapes.Blocks.PortType.Signal))
+            Me.OutputPorts.Add(New OutputPort(Me, "CloseOverrideSwitch", Shapes.Blocks.PortType.Signal))
+            Me.OutputPorts.Add(New OutputPort(Me, "CloseOverridePotentiometer", Shapes.Blocks.PortType.Signal))
+            Me.OutputPorts.Add(New OutputPort(Me, "CloseEffectiveOutput", Shapes.Blocks.PortType.Signal))
+            Me.OutputPorts.Add(New OutputPort(Me, "OpenOverrideSwitch", Shapes.Blocks.PortType.Signal))
+            Me.OutputPorts.Add(New OutputPort(Me, "OpenOverridePotentiometer", Shapes.Blocks.PortType.Signal))
+            Me.OutputPorts.Add(New OutputPort(Me, "OpenEffectiveOutput", Shapes.Blocks.PortType.Signal))
 
             ' Priority defaults to 16, and that default is tied to the Position input through
             ' ConditionalLinkedPorts.

@@ -199,7 +199,7 @@ Namespace Shapes.Blocks.IP
 			Me.Index = 0
 			' The Update port is typed numeric but displayed with a Boolean format. This is set
 			' only in this constructor.
-			DirectCast(Me.UpdateOutput, Port).Format = New Gpl.Model.Shapes.Formats.BooleanFormat()
+			DirectCast(Me.UpdateOutput, Port).Format = New Gpl.Model.Shapes.Blocks.BooleanFormat()
 		End Sub
 
 		''' <summary>
