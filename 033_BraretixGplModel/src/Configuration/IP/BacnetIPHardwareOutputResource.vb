@@ -110,7 +110,7 @@ Namespace Configuration.IP
         <DisplayName("Signal type")>
         <DefaultValue(BacnetIPOutputSignalType.Unassigned)>
         <CustomEnumProvider("OnQuerySupportedSignalTypes", False, True)>
-        <ValueRepresentation(Braretix.Shared.Properties.ValueRepresentation.NumericValue)>
+        <ValueRepresentation(Braretix.Shared.Properties.ValueRepresentation.AsNumeric)>
         <ResourceDrivenUserTrigger(True, True)>
         Public ReadOnly Property SignalType As GenericProperty(Of BacnetIPOutputSignalType)
             Get
@@ -182,7 +182,7 @@ Namespace Configuration.IP
         <Operational(False)>
         <DefaultValue(10)>
         <DisplayName("Period")>
-        <XmlElementName("PWMPeriod")>
+        <[Shared].Properties.XmlElementName("PWMPeriod")>
         <Range(2, 65)>
         Public ReadOnly Property PwmPeriod As PropertyWithUnits(Of Single)
             Get
@@ -197,7 +197,7 @@ Namespace Configuration.IP
         <Category("Configuration")>
         <Operational(False)>
         <DisplayName("Default value")>
-        <XmlElementName("RelinquishDefault")>
+        <[Shared].Properties.XmlElementName("RelinquishDefault")>
         <Reportable(True, 30, "Default Value")>
         <DisplayValueProvider("GetFormattedDefaultValue")>
         Public ReadOnly Property [Default] As PropertyWithUnits(Of Single)
@@ -208,9 +208,9 @@ Namespace Configuration.IP
 
         <Category("BACnet Properties")>
         <DisplayName("Object unit")>
-        <DefaultValue(EngineeringUnits.NoUnit)>
-        <ValueRepresentation(Braretix.Shared.Properties.ValueRepresentation.NumericValue)>
-        <XmlElementName("Units")>
+        <DefaultValue(EngineeringUnits.NoUnits)>
+        <ValueRepresentation(Braretix.Shared.Properties.ValueRepresentation.AsNumeric)>
+        <[Shared].Properties.XmlElementName("Units")>
         <Operational(False)>
         Public ReadOnly Property ObjectUnit As GenericProperty(Of EngineeringUnits)
             Get
@@ -234,7 +234,7 @@ Namespace Configuration.IP
         ''' </summary>
         <Category("BACnet Properties")>
         <DisplayName("COV max send time")>
-        <XmlElementName("CovMaxSendTime")>
+        <[Shared].Properties.XmlElementName("CovMaxSendTime")>
         <DefaultValue(300)>
         <Operational(False)>
         Public Overridable ReadOnly Property CovPeriod As PropertyWithUnits(Of Integer)
@@ -257,7 +257,7 @@ Namespace Configuration.IP
         <DisplayName("Broadcast mode")>
         <DefaultValue(BacnetIPNetworkValueBroadcastMode.None)>
         <Operational(False)>
-        <ValueRepresentation(Braretix.Shared.Properties.ValueRepresentation.NumericValue)>
+        <ValueRepresentation(Braretix.Shared.Properties.ValueRepresentation.AsNumeric)>
         <ResourceDrivenUserTrigger(True, True)>
         Public ReadOnly Property BroadcastMode As GenericProperty(Of BacnetIPNetworkValueBroadcastMode)
             Get
@@ -280,7 +280,7 @@ Namespace Configuration.IP
         ''' </summary>
         <Category("Options")>
         <DisplayName("Output mode")>
-        <XmlElementName("DuoTriac")>
+        <[Shared].Properties.XmlElementName("DuoTriac")>
         <XmlVisible(False)>
         <Operational(False)>
         Public ReadOnly Property DuoUseTriac As GenericProperty(Of Boolean)
@@ -304,7 +304,7 @@ Namespace Configuration.IP
         ''' </summary>
         <Category("Alarm")>
         <MergeInParent(True)>
-        <XmlElementName("")>
+        <[Shared].Properties.XmlElementName("")>
         Public ReadOnly Property AlarmProperty As GenericProperty(Of BacnetIPAlarm) Implements IBacnetIPAlarmProvider.AlarmProperty
             Get
                 Return Properties("Alarm")
@@ -764,7 +764,7 @@ Namespace Configuration.IP
                 Select Case SignalType.Value
                     Case BacnetIPOutputSignalType.Unassigned
                         BroadcastMode.Value = BacnetIPNetworkValueBroadcastMode.None
-                        ObjectUnit.Value = EngineeringUnits.NoUnit
+                        ObjectUnit.Value = EngineeringUnits.NoUnits
                         ResourceFormat = Nothing
                     Case BacnetIPOutputSignalType.Analog0To20Milliamps
                         Minimum.Value = 0
@@ -793,7 +793,7 @@ Namespace Configuration.IP
                         Maximum.Value = 10
                         MinimumOnTime.Value = 0
                         MinimumOffTime.Value = 0
-                        ObjectUnit.Value = EngineeringUnits.NoUnit
+                        ObjectUnit.Value = EngineeringUnits.NoUnits
                         DuoUseTriac.Value = (duoMode = BacnetIPDigitalOutputDuoMode.Select24V)
                         ' An existing BooleanFormat is kept so user-defined state texts survive
                         ' switching between Digital and Floating. Only a missing or non-boolean
@@ -804,7 +804,7 @@ Namespace Configuration.IP
                     Case BacnetIPOutputSignalType.Floating
                         MinimumOnTime.Value = 0
                         MinimumOffTime.Value = 0
-                        ObjectUnit.Value = EngineeringUnits.NoUnit
+                        ObjectUnit.Value = EngineeringUnits.NoUnits
                         DuoUseTriac.Value = (duoMode = BacnetIPDigitalOutputDuoMode.Select24V)
                         If ResourceFormat Is Nothing OrElse TypeOf ResourceFormat IsNot BooleanFormat Then
                             ResourceFormat = New BooleanFormat()
@@ -833,7 +833,7 @@ Namespace Configuration.IP
             End If
 
             ' CovIncrement is expressed in the object unit. NoUnit leaves it without base units.
-            If ObjectUnit.Value = EngineeringUnits.NoUnit Then
+            If ObjectUnit.Value = EngineeringUnits.NoUnits Then
                 CovIncrement.SetBaseUnits(Nothing)
             Else
                 CovIncrement.SetBaseUnits(UnitsManager.GetUnit(ObjectUnit.Value))
@@ -854,7 +854,7 @@ Namespace Configuration.IP
                         If TypeOf ResourceFormat Is EngineeringUnitsFormat Then
                             ObjectUnit.Value = CType(ResourceFormat, EngineeringUnitsFormat).Units.Id
                         Else
-                            ObjectUnit.Value = EngineeringUnits.NoUnit
+                            ObjectUnit.Value = EngineeringUnits.NoUnits
                         End If
                 End Select
             End If

@@ -12,7 +12,7 @@ Namespace Shapes.Blocks.IP
     <Serializable()> _
     <SinglePlatformRequirement("IP.Bacnet")> _
     Public MustInherit Class GenericBacnetIPValueObject
-        Inherits Shapes.Block
+        Inherits Shapes.Blocks.Block
         Implements IGenericBlock
 
 #Region "Properties"
@@ -21,28 +21,28 @@ Namespace Shapes.Blocks.IP
         ''' </summary>
         Public MustOverride Function GetPrimeBlockType() As System.Type Implements IGenericBlock.GetPrimeBlockType
 
-        Public Overrides ReadOnly Property Category() As Shapes.BlockCategory
+        Public Overrides ReadOnly Property Category() As Shapes.Blocks.BlockCategory
             Get
                 Return BlockCategory.IPModules
             End Get
         End Property
 
         <System.ComponentModel.Browsable(False)> _
-        Public ReadOnly Property NumberInput() As Shapes.InputPort
+        Public ReadOnly Property NumberInput() As Shapes.Blocks.InputPort
             Get
                 Return Me.InputPorts("Number")
             End Get
         End Property
 
         <System.ComponentModel.Browsable(False)> _
-        Public ReadOnly Property InputInput() As Shapes.InputPort
+        Public ReadOnly Property InputInput() As Shapes.Blocks.InputPort
             Get
                 Return Me.InputPorts("Input")
             End Get
         End Property
 
         <System.ComponentModel.Browsable(False)> _
-        Public ReadOnly Property PriorityInput() As Shapes.InputPort
+        Public ReadOnly Property PriorityInput() As Shapes.Blocks.InputPort
             Get
                 Return Me.InputPorts("Priority")
             End Get
@@ -70,7 +70,7 @@ Namespace Shapes.Blocks.IP
         End Property
 
         <System.ComponentModel.Browsable(False)> _
-        Public ReadOnly Property OutputOutput() As Shapes.OutputPort
+        Public ReadOnly Property OutputOutput() As Shapes.Blocks.OutputPort
             Get
                 Return Me.OutputPorts("Output")
             End Get
@@ -123,14 +123,14 @@ Namespace Shapes.Blocks.IP
             Me.Width = 132
 
             Me.CreatePorts()
-            Me.OutOfServiceOutput.Format = New Shapes.Formats.BooleanFormat()
-            Me.FaultOutput.Format = New Shapes.Formats.BooleanFormat()
+            Me.OutOfServiceOutput.Format = New Shapes.Blocks.BooleanFormat()
+            Me.FaultOutput.Format = New Shapes.Blocks.BooleanFormat()
 
             ' Priority is shown with the standard BACnet priority enumeration. The other hidden
             ' status outputs are Boolean.
             Me.PriorityOutput.Format = CustomEnumerations.GeneralEnumerationManager.Instance.GetEnumerationFormat("Bacnet.Standard.Priority")
-            Me.UpdateOutput.Format = New Shapes.Formats.BooleanFormat()
-            Me.InAlarmOutput.Format = New Shapes.Formats.BooleanFormat()
+            Me.UpdateOutput.Format = New Shapes.Blocks.BooleanFormat()
+            Me.InAlarmOutput.Format = New Shapes.Blocks.BooleanFormat()
         End Sub
 
         ''' <summary>
@@ -153,19 +153,19 @@ Namespace Shapes.Blocks.IP
         ''' properties above, which index the collections by name.
         ''' </summary>
         Protected Overridable Sub CreatePorts()
-            Me.InputPorts.Add(New InputPort(Me, "Number", Shapes.PortType.Signal, True))
-            Me.InputPorts.Add(New InputPort(Me, "Input", Shapes.PortType.Signal, False, 3))
-            Me.InputPorts.Add(New InputPort(Me, "Priority", Shapes.PortType.Signal))
-            Me.InputPorts.Add(New InputPort(Me, "TriggerBroadcast", Shapes.PortType.Signal))
-            Me.InputPorts.Add(New InputPort(Me, "TriggerTrendLog", Shapes.PortType.Signal))
-            Me.InputPorts.Add(New InputPort(Me, "AlarmInhibit", Shapes.PortType.Signal, False, 10))
+            Me.InputPorts.Add(New InputPort(Me, "Number", Shapes.Blocks.PortType.Signal, True))
+            Me.InputPorts.Add(New InputPort(Me, "Input", Shapes.Blocks.PortType.Signal, False, 3))
+            Me.InputPorts.Add(New InputPort(Me, "Priority", Shapes.Blocks.PortType.Signal))
+            Me.InputPorts.Add(New InputPort(Me, "TriggerBroadcast", Shapes.Blocks.PortType.Signal))
+            Me.InputPorts.Add(New InputPort(Me, "TriggerTrendLog", Shapes.Blocks.PortType.Signal))
+            Me.InputPorts.Add(New InputPort(Me, "AlarmInhibit", Shapes.Blocks.PortType.Signal, False, 10))
 
-            Me.OutputPorts.Add(New OutputPort(Me, "Output", Shapes.PortType.Signal))
-            Me.OutputPorts.Add(New OutputPort(Me, "OutOfService", Shapes.PortType.Signal))
-            Me.OutputPorts.Add(New OutputPort(Me, "Fault", Shapes.PortType.Signal))
-            Me.OutputPorts.Add(New OutputPort(Me, "Priority", Shapes.PortType.Signal))
-            Me.OutputPorts.Add(New OutputPort(Me, "Update", Shapes.PortType.Signal))
-            Me.OutputPorts.Add(New OutputPort(Me, "InAlarm", Shapes.PortType.Signal))
+            Me.OutputPorts.Add(New OutputPort(Me, "Output", Shapes.Blocks.PortType.Signal))
+            Me.OutputPorts.Add(New OutputPort(Me, "OutOfService", Shapes.Blocks.PortType.Signal))
+            Me.OutputPorts.Add(New OutputPort(Me, "Fault", Shapes.Blocks.PortType.Signal))
+            Me.OutputPorts.Add(New OutputPort(Me, "Priority", Shapes.Blocks.PortType.Signal))
+            Me.OutputPorts.Add(New OutputPort(Me, "Update", Shapes.Blocks.PortType.Signal))
+            Me.OutputPorts.Add(New OutputPort(Me, "InAlarm", Shapes.Blocks.PortType.Signal))
 
             ' Number and Priority are marked as dependency-only.
             DirectCast(Me.NumberInput.Configuration, InputPortConfiguration).DependencyOnly = True
@@ -399,7 +399,7 @@ Namespace Shapes.Blocks.IP
             ' The Update format can only be set after CreatePorts has added the Update port.
             Me.CreatePorts()
             Me.Width = 156
-            Me.UpdateOutput.Format = New Shapes.Formats.BooleanFormat
+            Me.UpdateOutput.Format = New Shapes.Blocks.BooleanFormat
         End Sub
 
         ''' <summary>
@@ -451,10 +451,10 @@ Namespace Shapes.Blocks.IP
     <SinglePlatformRequirement("IP.Bacnet")> _
     <SinglePlatformRequirement("Template:BacnetHardwareOutputFloating")> _
     Public Class BacnetIPFloatingOutput
-        Inherits Shapes.Block
-        Implements Shapes.ISelfResourceManageable
-        Implements Shapes.ILimitedResource
-        Implements Shapes.IResourceDrivenContent
+        Inherits Shapes.Blocks.Block
+        Implements Shapes.Blocks.ISelfResourceManageable
+        Implements Shapes.Blocks.ILimitedResource
+        Implements Shapes.Blocks.IResourceDrivenContent
 
         ''' <summary>
         ''' Default programmatic name (without using resource name).
@@ -481,7 +481,7 @@ Namespace Shapes.Blocks.IP
             Return Shapes.Shape.GetBlockImage("FloatingOutput")
         End Function
 
-        Public Overrides ReadOnly Property Category() As Shapes.BlockCategory
+        Public Overrides ReadOnly Property Category() As Shapes.Blocks.BlockCategory
             Get
                 Return BlockCategory.Outputs
             End Get
@@ -496,7 +496,7 @@ Namespace Shapes.Blocks.IP
         <NonSerialized()> _
         Private m_ResourceManagementEnabled As Boolean = True
 
-        Private Property Braretix_Gpl_Model_Shapes_ISelfResourceManageable_ResourceManagementEnabled() As Boolean Implements Shapes.ISelfResourceManageable.ResourceManagementEnabled
+        Private Property Braretix_Gpl_Model_Shapes_ISelfResourceManageable_ResourceManagementEnabled() As Boolean Implements Shapes.Blocks.ISelfResourceManageable.ResourceManagementEnabled
             Get
                 Return m_ResourceManagementEnabled
             End Get
@@ -505,7 +505,7 @@ Namespace Shapes.Blocks.IP
             End Set
         End Property
 
-        Public ReadOnly Property IndexProperty() As Shapes.LimitedResourceProperty Implements Shapes.ILimitedResource.IndexProperty
+        Public ReadOnly Property IndexProperty() As Shapes.LimitedResourceProperty Implements Shapes.Blocks.ILimitedResource.IndexProperty
             Get
                 Return Me.Properties("Index")
             End Get
@@ -515,7 +515,7 @@ Namespace Shapes.Blocks.IP
         <System.ComponentModel.DisplayName("Number")> _
         <System.ComponentModel.Description("The output block number")> _
         <PropertyAllowUndefinedValue(False)> _
-        Public Property Index() As Integer Implements Shapes.ILimitedResource.Index
+        Public Property Index() As Integer Implements Shapes.Blocks.ILimitedResource.Index
             Get
                 ' CInt of an empty value gives 0.
                 Return CInt(Me.IndexProperty.Value)
@@ -525,7 +525,7 @@ Namespace Shapes.Blocks.IP
             End Set
         End Property
 
-        Public Overridable ReadOnly Property ResourceType() As System.Type Implements Shapes.ISelfResourceManageable.ResourceType
+        Public Overridable ReadOnly Property ResourceType() As System.Type Implements Shapes.Blocks.ILimitedResource.ResourceType
             Get
                 Return GetType(Braretix.Gpl.Model.Configuration.IP.BacnetIPFloatingOutputResource)
             End Get
@@ -543,7 +543,7 @@ Namespace Shapes.Blocks.IP
         End Property
 
         <System.ComponentModel.Browsable(False)> _
-        Public ReadOnly Property PriorityInput() As Shapes.InputPort
+        Public ReadOnly Property PriorityInput() As Shapes.Blocks.InputPort
             Get
                 Return Me.InputPorts("Priority")
             End Get
@@ -641,7 +641,7 @@ Namespace Shapes.Blocks.IP
         ''' The port set is fixed by CreatePorts. Resource changes only alter program-only flags and
         ''' formats, never which ports exist.
         ''' </summary>
-        Public ReadOnly Property UseDynamicPortCreation() As Boolean Implements Shapes.IResourceDrivenContent.UseDynamicPortCreation
+        Public ReadOnly Property UseDynamicPortCreation() As Boolean Implements Shapes.Blocks.IDynamicIOBlock.UseDynamicPortCreation
             Get
                 Return False
             End Get
@@ -692,17 +692,17 @@ Namespace Shapes.Blocks.IP
             ' Ports are created before any format is assigned, because the formats are set through
             ' name lookups.
             Me.CreatePorts()
-            Me.OpenStateOutput.Format = New Shapes.Formats.BooleanFormat()
-            Me.CloseStateOutput.Format = New Shapes.Formats.BooleanFormat()
+            Me.OpenStateOutput.Format = New Shapes.Blocks.BooleanFormat()
+            Me.CloseStateOutput.Format = New Shapes.Blocks.BooleanFormat()
 
             ' Both sides use the same override switch enumeration and a percentage unit for the
             ' potentiometer.
             Me.OpenOverrideSwitch.Format = CustomEnumerations.GeneralEnumerationManager.Instance.GetEnumerationFormat("Bacnet.Controllers.OverrideSwitch")
             Me.OpenOverridePotentiometer.Format = New Shapes.Formats.EngineeringUnitsFormat(Network.Data.Units.UnitsManager.GetUnit(Network.Data.Units.EngineeringUnits.Percentage))
-            Me.OpenEffectiveOutput.Format = New Shapes.Formats.BooleanFormat()
+            Me.OpenEffectiveOutput.Format = New Shapes.Blocks.BooleanFormat()
             Me.CloseOverrideSwitch.Format = CustomEnumerations.GeneralEnumerationManager.Instance.GetEnumerationFormat("Bacnet.Controllers.OverrideSwitch")
             Me.CloseOverridePotentiometer.Format = New Shapes.Formats.EngineeringUnitsFormat(Network.Data.Units.UnitsManager.GetUnit(Network.Data.Units.EngineeringUnits.Percentage))
-            Me.CloseEffectiveOutput.Format = New Shapes.Formats.BooleanFormat()
+            Me.CloseEffectiveOutput.Format = New Shapes.Blocks.BooleanFormat()
 
             Me.OpenPriorityOutput.Format = CustomEnumerations.GeneralEnumerationManager.Instance.GetEnumerationFormat("Bacnet.Standard.Priority")
             Me.ClosePriorityOutput.Format = CustomEnumerations.GeneralEnumerationManager.Instance.GetEnumerationFormat("Bacnet.Standard.Priority")
@@ -740,20 +740,20 @@ Namespace Shapes.Blocks.IP
         ''' </summary>
         Private Sub CreatePorts()
 
-            Me.InputPorts.Add(New InputPort(Me, "Position", Shapes.PortType.Signal, False))
-            Me.InputPorts.Add(New InputPort(Me, "Priority", Shapes.PortType.Signal, False, 1))
-            Me.OutputPorts.Add(New OutputPort(Me, "Position", Shapes.PortType.Signal, False))
-            Me.OutputPorts.Add(New OutputPort(Me, "Number", Shapes.PortType.Signal, False))
-            Me.OutputPorts.Add(New OutputPort(Me, "Close", Shapes.PortType.Signal, False))
-            Me.OutputPorts.Add(New OutputPort(Me, "Open", Shapes.PortType.Signal, False))
-            Me.OutputPorts.Add(New OutputPort(Me, "ClosePriority", Shapes.PortType.Signal))
-            Me.OutputPorts.Add(New OutputPort(Me, "OpenPriority", Shapes.PortType.Signal))
-            Me.OutputPorts.Add(New OutputPort(Me, "CloseOverrideSwitch", Shapes.PortType.Signal))
-            Me.OutputPorts.Add(New OutputPort(Me, "CloseOverridePotentiometer", Shapes.PortType.Signal))
-            Me.OutputPorts.Add(New OutputPort(Me, "CloseEffectiveOutput", Shapes.PortType.Signal))
-            Me.OutputPorts.Add(New OutputPort(Me, "OpenOverrideSwitch", Shapes.PortType.Signal))
-            Me.OutputPorts.Add(New OutputPort(Me, "OpenOverridePotentiometer", Shapes.PortType.Signal))
-            Me.OutputPorts.Add(New OutputPort(Me, "OpenEffectiveOutput", Shapes.PortType.Signal))
+            Me.InputPorts.Add(New InputPort(Me, "Position", Shapes.Blocks.PortType.Signal, False))
+            Me.InputPorts.Add(New InputPort(Me, "Priority", Shapes.Blocks.PortType.Signal, False, 1))
+            Me.OutputPorts.Add(New OutputPort(Me, "Position", Shapes.Blocks.PortType.Signal, False))
+            Me.OutputPorts.Add(New OutputPort(Me, "Number", Shapes.Blocks.PortType.Signal, False))
+            Me.OutputPorts.Add(New OutputPort(Me, "Close", Shapes.Blocks.PortType.Signal, False))
+            Me.OutputPorts.Add(New OutputPort(Me, "Open", Shapes.Blocks.PortType.Signal, False))
+            Me.OutputPorts.Add(New OutputPort(Me, "ClosePriority", Shapes.Blocks.PortType.Signal))
+            Me.OutputPorts.Add(New OutputPort(Me, "OpenPriority", Shapes.Blocks.PortType.Signal))
+            Me.OutputPorts.Add(New OutputPort(Me, "CloseOverrideSwitch", Shapes.Blocks.PortType.Signal))
+            Me.OutputPorts.Add(New OutputPort(Me, "CloseOverridePotentiometer", Shapes.Blocks.PortType.Signal))
+            Me.OutputPorts.Add(New OutputPort(Me, "CloseEffectiveOutput", Shapes.Blocks.PortType.Signal))
+            Me.OutputPorts.Add(New OutputPort(Me, "OpenOverrideSwitch", Shapes.Blocks.PortType.Signal))
+            Me.OutputPorts.Add(New OutputPort(Me, "OpenOverridePotentiometer", Shapes.Blocks.PortType.Signal))
+            Me.OutputPorts.Add(New OutputPort(Me, "OpenEffectiveOutput", Shapes.Blocks.PortType.Signal))
 
             ' Priority defaults to 16, and that default is tied to the Position input through
             ' ConditionalLinkedPorts.
@@ -803,11 +803,11 @@ Namespace Shapes.Blocks.IP
         ''' <summary>
         ''' The argument is not consulted; the resource held by the index property is released.
         ''' </summary>
-        Public Sub DeattachFromResource(ByVal resource As Configuration.ConfigurableResource) Implements Shapes.IResourceDrivenContent.DetachFromResource
+        Public Sub DeattachFromResource(ByVal resource As Configuration.ConfigurableResource) Implements Shapes.Blocks.IResourceDrivenContent.DeattachFromResource
             Me.IndexProperty.ReleaseResource()
         End Sub
 
-        Public Sub UpdateContent(ByVal resource As Configuration.ConfigurableResource) Implements Shapes.IResourceDrivenContent.UpdateContent
+        Public Sub UpdateContent(ByVal resource As Configuration.ConfigurableResource) Implements Shapes.Blocks.IResourceDrivenContent.UpdateContent
 
             ' Nothing is changed when no resource is given or the block is not yet part of a
             ' document.
@@ -832,7 +832,7 @@ Namespace Shapes.Blocks.IP
             End If
         End Sub
 
-        Protected Overrides Sub OnPortFormatChanged(ByVal e As Shapes.PortFormatChangedEventArgs)
+        Protected Overrides Sub OnPortFormatChanged(ByVal e As Shapes.Blocks.PortFormatChangedEventArgs)
             ' The base handler runs first. The resource update below then follows the port's own
             ' format change.
             MyBase.OnPortFormatChanged(e)
@@ -848,7 +848,7 @@ Namespace Shapes.Blocks.IP
             End If
         End Sub
 
-        Private Sub ChangeCloseOpenOutputResourceFormat(ByVal resource As Braretix.Gpl.Model.Configuration.IP.BacnetIPFloatingOutputResource, ByVal isCloseOutput As Boolean, ByVal newFormat As Shapes.Formats.PortFormat)
+        Private Sub ChangeCloseOpenOutputResourceFormat(ByVal resource As Braretix.Gpl.Model.Configuration.IP.BacnetIPFloatingOutputResource, ByVal isCloseOutput As Boolean, ByVal newFormat As Shapes.Blocks.PortFormat)
 
             ' The -1 check applies only to the side being changed. For example, with isCloseOutput
             ' True and CloseOutput -1 nothing happens, even when OpenOutput is set. With
