@@ -19,6 +19,7 @@ Imports Braretix.Gpl.Model.Shapes
 Imports Braretix.Shared.Collections.Generic
 Imports Braretix.Gpl.Model.Creators
 Imports Braretix.Gpl.Graphics.Utils
+Imports Shape = Braretix.Gpl.Graphics.Shapes.Shape
 
 Namespace Edit
 

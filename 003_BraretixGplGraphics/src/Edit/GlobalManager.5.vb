@@ -17,6 +17,9 @@ Imports Braretix.Gpl.Model.Shapes.Blocks
 Imports Braretix.Shared.Collections
 Imports Enums = Braretix.Gpl.Graphics.Edit.Enums
 Imports MouseEventArgs = System.Windows.Forms.MouseEventArgs
+Imports Shape = Braretix.Gpl.Graphics.Shapes.Shape
+Imports Block = Braretix.Gpl.Graphics.Shapes.Blocks.Block
+Imports Link = Braretix.Gpl.Graphics.Shapes.Ports.Link
 
 Namespace Edit
 Partial Public Class GlobalManager

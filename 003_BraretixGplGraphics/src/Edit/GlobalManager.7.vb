@@ -16,6 +16,12 @@ Imports Braretix.Gpl.Graphics.Shapes.Ports
 Imports Braretix.Gpl.Model.Shapes
 Imports Braretix.Gpl.Model.Shapes.Links
 Imports System.Drawing.Drawing2D
+Imports Shape = Braretix.Gpl.Graphics.Shapes.Shape
+Imports InputPort = Braretix.Gpl.Graphics.Shapes.Ports.InputPort
+Imports Link = Braretix.Gpl.Graphics.Shapes.Ports.Link
+Imports OutputPort = Braretix.Gpl.Graphics.Shapes.Ports.OutputPort
+Imports Port = Braretix.Gpl.Graphics.Shapes.Ports.Port
+Imports LinkCreatingEventArgs = Braretix.Gpl.Graphics.Edit.Events.LinkCreatingEventArgs
 
 Namespace Edit
 Partial Public Class GlobalManager

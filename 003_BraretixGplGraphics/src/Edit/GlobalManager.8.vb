@@ -13,6 +13,7 @@ Imports Braretix.Gpl.Graphics.Shapes
 Imports Braretix.Shared.Collections
 Imports Braretix.Gpl.Graphics.Utils
 Imports NLog
+Imports Link = Braretix.Gpl.Graphics.Shapes.Ports.Link
 
 Namespace Edit
     Partial Public Class GlobalManager

@@ -12,6 +12,9 @@ Imports Braretix.Gpl.Graphics.Edit.Images
 Imports Braretix.Gpl.Graphics.Edit.Colors
 Imports Braretix.Gpl.Model.Shapes.Blocks
 Imports Braretix.Gpl.Graphics.Shapes.Ports
+Imports InputPort = Braretix.Gpl.Graphics.Shapes.Ports.InputPort
+Imports Link = Braretix.Gpl.Graphics.Shapes.Ports.Link
+Imports OutputPort = Braretix.Gpl.Graphics.Shapes.Ports.OutputPort
 
 Namespace Edit
     Partial Public Class GlobalManager

@@ -911,7 +911,7 @@ Namespace Edit.Links
         ''' old value and that count. The whole path is then marked with the output port's
         ''' OccupiedValue. Paths with fewer than two points change nothing.
         ''' </summary>
-        Public Sub UpdateAvailability(ByVal link As Ports.Link)
+        Public Sub UpdateAvailability(ByVal link As Link)
             Dim p As PointF()
             Dim chEnd As Integer
             Dim k As Integer
