@@ -5,6 +5,7 @@ Public Enum EditorLockType
     LockShapeResize = 1 << 1
 
     LockLinkCreation = 1 << 2
+    Hide_BranchCode = 1 << 3
 
     ''' <summary>
     ''' LockAll is 7: all three lock bits set.

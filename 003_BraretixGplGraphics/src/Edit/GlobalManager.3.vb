@@ -308,7 +308,7 @@ Partial Public Class GlobalManager
         ' an empty region, which the caller disposes.
         Dim shapeRegion As New Region
         shapeRegion.MakeEmpty()
-        For Each shape In shapes
+        For Each shape As Shape In shapes
             shapeRegion.Union(shape.GetBounds)
         Next
 
@@ -424,7 +424,7 @@ Partial Public Class GlobalManager
         If IsObjectValid(MouseRegionEventArgs.Object) Then
             Select Case mouseRegion.Index
                 Case MouseInShape.InputPort
-                    If TypeOf obj Is Ports.InputPort Then
+                    If TypeOf obj Is InputPort Then
                         ' The update and manual-selection mode wrap the change so the new link
                         ' selection is painted once, by EndUpdate.
                         Me.BeginUpdate()
@@ -456,7 +456,7 @@ Partial Public Class GlobalManager
                     Exit Sub
                 Case MouseInShape.OutputPort
 
-                    If TypeOf obj Is Ports.OutputPort Then
+                    If TypeOf obj Is OutputPort Then
                         Me.BeginUpdate()
                         Me.SelectedLinks.Manual = True
                         Dim areaPort As MouseInShape = m_MouseEventHolder.Index And Not MouseInShape.CreatingRegionLeftInput

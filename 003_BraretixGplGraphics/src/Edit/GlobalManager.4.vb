@@ -39,14 +39,14 @@ Partial Public Class GlobalManager
 
         ' The input ports are captured before the reconnect event is raised, because afterwards
         ' the links are looked up again on the new output port by input port.
-        For Each link In RelinkItems
+        For Each link As Link In RelinkItems
             relinkedInputPorts.Add(link.InputPort)
         Next
         ReconnectedLink(m_MouseEventHolder.Port, outputPort)
 
         ' Reselects only those links on the new output port whose input port was part of the
         ' relinked set.
-        For Each link In outputPort.Links
+        For Each link As Link In outputPort.Links
             If (relinkedInputPorts.Contains(link.InputPort)) Then
                 SelectedLinks.Add(link)
             End If
@@ -155,7 +155,7 @@ Partial Public Class GlobalManager
         Dim region = m_PointManager.GetLogicRectangleFromMouseEvent(rectRegion)
 
         Dim result = New LinkDictionary(Nothing, False)
-        For Each link In m_Links
+        For Each link As Link In m_Links
             If link.IntersectWith(region) Then result.Add(link)
         Next
         Return result
@@ -264,7 +264,7 @@ Partial Public Class GlobalManager
     Private Sub ForcingShowValue()
         If Not PageLoaded Then Return
         If Logger.IsDebugEnabled Then Logger.Debug("Forces to show all the output port values with editor {0}.", Index)
-        For Each port In m_OutputPorts.Values
+        For Each port As OutputPort In m_OutputPorts.Values
             m_ImageManager.DrawLinkValue(port, Me)
         Next
     End Sub
@@ -282,7 +282,7 @@ Partial Public Class GlobalManager
         If value IsNot Nothing Then
             m_Document = value
             Size(Sizes.Page) = m_Document.PageSize
-            For Each shape In value.Shapes
+            For Each shape As Model.Shapes.Shape In value.Shapes
                 graphicalObjectCollection.Add(AddShape(shape))
             Next
             If Logger.IsDebugEnabled Then
@@ -311,7 +311,7 @@ Partial Public Class GlobalManager
             For Each item In m_Shapes
                 Select Case item.TypeIndex
                     Case ShapeTypes.Block, ShapeTypes.SingleInput, ShapeTypes.SingleOutput, ShapeTypes.CompressedBlock, ShapeTypes.OutGoingTag, ShapeTypes.IncomingTag
-                        Dim block = CType(item, PortBlock).Block
+                        Dim block = CType(item.LogicObject, Model.Shapes.Blocks.Block)
                         LoadLink(block)
                     Case ShapeTypes.SingleInputPort, ShapeTypes.SingleOutputPort
                         If TypeOf CType(item, SinglePort).GetPort().LogicPort Is ExportedInputPort Then
@@ -339,7 +339,7 @@ Partial Public Class GlobalManager
 #End Region
     Public Function GetMinimumRectangleCollection() As List(Of Rectangle)
         Dim result As New List(Of Rectangle)
-        For Each shape In m_Shapes
+        For Each shape As Shape In m_Shapes
             ' Clears Checked on every shape before any fill pass, so a flag left from an earlier
             ' call does not carry over.
             shape.Checked = False
@@ -368,7 +368,7 @@ Partial Public Class GlobalManager
             outputPort = CType(port, IOutputPort)
             ' Links are read from the output side only, so each link is reached once from its
             ' source port.
-            For Each link In outputPort.GetOutgoingLinks()
+            For Each link As Model.Shapes.Blocks.Link In outputPort.GetOutgoingLinks()
                 AddLink(link, False)
             Next
         End If
@@ -526,7 +526,7 @@ Partial Public Class GlobalManager
             AddingShapeToGetImageOnly = True
             Dim shapeItems = GetShapes(value)
             Dim bound = Rectangle.Empty
-            For Each shape In shapeItems
+            For Each shape As Shape In shapeItems
                 If bound.IsEmpty Then
                     bound = shape.GetBounds()
                 Else
@@ -553,7 +553,7 @@ Partial Public Class GlobalManager
 
             End Using
             ' The shapes were built only for this image, so they are disposed here.
-            For Each shape In shapeItems
+            For Each shape As Shape In shapeItems
                 shape.Dispose()
 
             Next

@@ -153,7 +153,7 @@ Partial Public Class GlobalManager
 
             ' HitTestIndex is tested as a bit flag; only a hit on the body counts, whatever other
             ' flags are set.
-            If (shape.MouseAtRegion(e).Index And HitTestIndex.Body) > 0 Then
+            If (shape.MouseAtRegion(e).Index And MouseInShape.InSide) > 0 Then
                 m_IsManual = True
                 m_Shapes.BringToFront(shape)
                 m_IsManual = False

@@ -466,13 +466,13 @@ Partial Public Class GlobalManager
                     PointManager.AdjustWorkSpace(obj.Bounds)
                     page = page + obj.Location
                     Me.PointManager.MoveScrollbarTo(New Point(itemRect.Left + (itemRect.Width - visibleRect.Width) \ 2, _
-                                                              page.Y - GlobalManager.Size(Enums.Sizes.Port).Height))
+                                                              page.Y - Me.Size(Enums.Sizes.Port).Height))
                 ElseIf itemRect.Height <= visibleRect.Height Then
                     items.Sort(New Model.Shapes.GraphicalObjectLocationComparer(True, True))
                     Dim obj As Model.Shapes.IGraphicalObject = items(0)
                     PointManager.AdjustWorkSpace(obj.Bounds)
                     page = page + obj.Location
-                    Me.PointManager.MoveScrollbarTo(New Point(page.X - GlobalManager.Size(Enums.Sizes.Port).Height, _
+                    Me.PointManager.MoveScrollbarTo(New Point(page.X - Me.Size(Enums.Sizes.Port).Height, _
                                                               itemRect.Top + (itemRect.Height - visibleRect.Height) \ 2))
                 Else
                     items.Sort(New Model.Shapes.GraphicalObjectLocationComparer(False, True))

@@ -175,18 +175,18 @@ Partial Public Class GlobalManager
                 Case MouseActions.LinkInputPort, MouseActions.LinkOutputPort
                     ' Locks are bit flags, so several can apply at once. A link lock turns a new
                     ' link drag into a move of the touched items.
-                    index = CType(If((m_LockType And Editor_Lock.LinkLockType) > 0, MouseActions.MoveItems, index), MouseActions)
+                    index = CType(If((m_LockType And EditorLockType.LockLinkCreation) > 0, MouseActions.MoveItems, index), MouseActions)
                 Case MouseActions.MoveItems
                     ' With a move lock, dragging selected items draws a selection rectangle
                     ' instead.
-                    index = CType(If((m_LockType And Editor_Lock.MoveLockType) > 0, MouseActions.SelectItems, index), MouseActions)
+                    index = CType(If((m_LockType And EditorLockType.LockShapeMove) > 0, MouseActions.SelectItems, index), MouseActions)
 
                 Case MouseActions.RelinkInputPort, MouseActions.RelinkOutputPort
-                    index = CType(If((m_LockType And Editor_Lock.LinkLockType) > 0, MouseActions.SelectItems, index), MouseActions)
+                    index = CType(If((m_LockType And EditorLockType.LockLinkCreation) > 0, MouseActions.SelectItems, index), MouseActions)
                 Case Else
                     If IsResizing(index) Then
                         ' With a resize lock, the resize handle does nothing.
-                        index = CType(If((m_LockType And Editor_Lock.ResizeLockType) > 0, MouseActions.No, index), MouseActions)
+                        index = CType(If((m_LockType And EditorLockType.LockShapeResize) > 0, MouseActions.No, index), MouseActions)
                     End If
             End Select
 
@@ -263,7 +263,7 @@ Partial Public Class GlobalManager
             ' shifted by s. For example, a point at (100, 50) with a scroll of (20, 0) becomes
             ' (80, 50).
             Dim l As Point = m_MousePoints(Points.DynamicMouseDown) - s
-            Dim evt As New MouseEventArgs(e.Button, e.Clicks, l.X, l.Y, e.Delta)
+            Dim evt As New System.Windows.Forms.MouseEventArgs(e.Button, e.Clicks, l.X, l.Y, e.Delta)
 
             Select Case MouseAction
                 Case MouseActions.MoveItems
@@ -570,7 +570,7 @@ Partial Public Class GlobalManager
             Return
         End If
         Dim p As Point = m_GraphEditor.PointToClient(System.Windows.Forms.Cursor.Position)
-        MouseAtRegion(New MouseEventArgs(m_MouseMove.Button, m_MouseMove.Clicks, p.X, p.Y, m_MouseMove.Delta))
+        MouseAtRegion(New System.Windows.Forms.MouseEventArgs(m_MouseMove.Button, m_MouseMove.Clicks, p.X, p.Y, m_MouseMove.Delta))
     End Sub
 
     Private Sub m_Document_ShapeAdded(ByVal sender As Object, ByVal e As Braretix.Gpl.Model.Shapes.ShapeEventArgs) Handles m_Document.ShapeAdded

@@ -208,7 +208,7 @@ Namespace Shapes
         Public Sub New(modelShape As Model.Shapes.TextShape, manager As GlobalManager, rounder As Integer)
             ' Rounder is 9 for cut corners and 1 otherwise. The CornerStyle handler uses the same
             ' values.
-            MyBase.New(modelShape, manager, IIf(modelShape.CornerStyle = CornerStyle.Cut, 9, 1), ShapeTypes.TextShape, Color.FromArgb(255, Color.White))
+            MyBase.New(modelShape, manager, IIf(modelShape.CornerStyle = CornerStyle.Round, 9, 1), ShapeTypes.TextShape, System.Drawing.Color.FromArgb(255, System.Drawing.Color.White))
             ' This must come before Me.Text, whose setter writes through m_ShapeLink.
             m_ShapeLink = modelShape
             Me.Text = modelShape.Text
@@ -482,7 +482,7 @@ Namespace Shapes
                     OnPropertyChanged(Me, e)
                 Case NameOf(Model.Shapes.TextShape.CornerStyle)
                     ' This uses the same mapping as the constructor.
-                    Me.Rounder = IIf(m_ShapeLink.CornerStyle = CornerStyle.Cut, 9, 1)
+                    Me.Rounder = IIf(m_ShapeLink.CornerStyle = CornerStyle.Round, 9, 1)
                     OnPropertyChanged(Me, e)
                 Case NameOf(Model.Shapes.TextShape.UseRtf)
                     AdjustSize()

@@ -36,70 +36,70 @@ Namespace Edit.Colors
             Get
                 Select Case index
                     Case Enums.Colors.GridBack
-                        Return Color.White
+                        Return System.Drawing.Color.White
                     Case Enums.Colors.GridFore
-                        Return Color.LightGray
+                        Return System.Drawing.Color.LightGray
 
                     Case Enums.Colors.LinkBack
-                        Return CType(CustomizablePropertyManager.GetPropertyValue(Me.GetType, "LinkBack", Color.FromArgb(LinkBackColorTransparence, Color.LightBlue)), Color)
+                        Return CType(CustomizablePropertyManager.GetPropertyValue(Me.GetType, "LinkBack", System.Drawing.Color.FromArgb(LinkBackColorTransparence, System.Drawing.Color.LightBlue)), Color)
                     Case Enums.Colors.LinkBorde
-                        Return Color.Gray
+                        Return System.Drawing.Color.Gray
                     Case Enums.Colors.MouseSelect
                         ' Black at alpha 20, so the mouse selection area barely tints what lies
                         ' under it.
-                        Return Color.FromArgb(MouseSelectColorTransparence, Color.Black.R, Color.Black.G, Color.Black.B)
+                        Return System.Drawing.Color.FromArgb(MouseSelectColorTransparence, System.Drawing.Color.Black.R, System.Drawing.Color.Black.G, System.Drawing.Color.Black.B)
                     Case Enums.Colors.CreatingLink
-                        Return CType(CustomizablePropertyManager.GetPropertyValue(Me.GetType, "LinkBack", Color.FromArgb(255, 200, 200, 200)), Color)
+                        Return CType(CustomizablePropertyManager.GetPropertyValue(Me.GetType, "LinkBack", System.Drawing.Color.FromArgb(255, 200, 200, 200)), Color)
 
                     Case Enums.Colors.PortBack
-                        Return Color.DodgerBlue
+                        Return System.Drawing.Color.DodgerBlue
                     Case Enums.Colors.PortBackRunTime
-                        Return Color.Red
+                        Return System.Drawing.Color.Red
 
                     Case Enums.Colors.ShapeBack
-                        Return Color.DodgerBlue
+                        Return System.Drawing.Color.DodgerBlue
                     Case Enums.Colors.ShapeBord
-                        Return CType(CustomizablePropertyManager.GetPropertyValue(Me.GetType, "ShapeBord", Color.Black), Color)
+                        Return CType(CustomizablePropertyManager.GetPropertyValue(Me.GetType, "ShapeBord", System.Drawing.Color.Black), Color)
                     Case Enums.Colors.ShapeFieldBack
-                        Return Color.White
+                        Return System.Drawing.Color.White
                     Case Enums.Colors.ShapeFore
-                        Return Color.Black
+                        Return System.Drawing.Color.Black
                     Case Enums.Colors.ShapeSelect, Enums.Colors.ShapeHandle
-                        Return Color.FromArgb(ShapeSelectColorTransparence, Color.Black)
+                        Return System.Drawing.Color.FromArgb(ShapeSelectColorTransparence, System.Drawing.Color.Black)
 
                     Case Enums.Colors.LinkSelect
-                        Return CType(CustomizablePropertyManager.GetPropertyValue(Me.GetType, "LinkSelect", Color.FromArgb(LinkBackColorTransparence, Color.Pink)), Color)
+                        Return CType(CustomizablePropertyManager.GetPropertyValue(Me.GetType, "LinkSelect", System.Drawing.Color.FromArgb(LinkBackColorTransparence, System.Drawing.Color.Pink)), Color)
 
                     Case Enums.Colors.ShapeSelectMaster
-                        Return Color.FromArgb(ShapeSelectMasterColorTransparence, Color.Red)
+                        Return System.Drawing.Color.FromArgb(ShapeSelectMasterColorTransparence, System.Drawing.Color.Red)
 
                     Case Enums.Colors.PortFieldBack
-                        Return CType(CustomizablePropertyManager.GetPropertyValue(Me.GetType, "PortBack", Color.FromArgb(LinkBackColorTransparence, Color.FromArgb(130, 126, 211))), Color)
+                        Return CType(CustomizablePropertyManager.GetPropertyValue(Me.GetType, "PortBack", System.Drawing.Color.FromArgb(LinkBackColorTransparence, System.Drawing.Color.FromArgb(130, 126, 211))), Color)
                     Case Enums.Colors.PortFieldBorde
-                        Return Color.Blue
+                        Return System.Drawing.Color.Blue
 
                     Case Enums.Colors.ThumbnailBack
-                        Return Color.White
+                        Return System.Drawing.Color.White
                     Case Enums.Colors.ThumbnailFore
-                        Return Color.FromArgb(ThumbnailTransparence, 255, 128, 0)
+                        Return System.Drawing.Color.FromArgb(ThumbnailTransparence, 255, 128, 0)
                     Case Enums.Colors.ThumbnailForeBorde
-                        Return Color.FromArgb(70, 255, 128, 0)
+                        Return System.Drawing.Color.FromArgb(70, 255, 128, 0)
 
                     Case Enums.Colors.BrokenLink
-                        Return Color.White
+                        Return System.Drawing.Color.White
 
                     Case Enums.Colors.Text
-                        Return Color.Black
+                        Return System.Drawing.Color.Black
 
                     Case Enums.Colors.Shadow
-                        Return Color.FromArgb(ShadowTransparence, Color.Black)
+                        Return System.Drawing.Color.FromArgb(ShadowTransparence, System.Drawing.Color.Black)
 
                     Case Enums.Colors.OutOfPage
-                        Return Color.FromArgb(255, 145, 145, 145)
+                        Return System.Drawing.Color.FromArgb(255, 145, 145, 145)
 
 
                     Case Else
-                        Return Color.Black
+                        Return System.Drawing.Color.Black
                 End Select
 
             End Get
@@ -207,7 +207,7 @@ Namespace Edit.Colors
                 ' The outline is five times as opaque as the fill, capped at 255; the default
                 ' alpha of 20 gives 100.
                 Dim Value As Integer = Math.Min(255, Me.m_Colors(index).A * 5)
-                Me.m_Pens(index) = New System.Drawing.Pen(Color.FromArgb(Value, Me.m_Colors(index).R, Me.m_Colors(index).G, Me.m_Colors(index).B), Me.GetBorderSize(index))
+                Me.m_Pens(index) = New System.Drawing.Pen(System.Drawing.Color.FromArgb(Value, Me.m_Colors(index).R, Me.m_Colors(index).G, Me.m_Colors(index).B), Me.GetBorderSize(index))
             Else
                 Me.m_Pens(index) = New System.Drawing.Pen(Me.m_Colors(index), Me.GetBorderSize(index))
             End If
@@ -238,7 +238,7 @@ Namespace Edit.Colors
 
                 ' Rebuilding the value from its ARGB makes an unnamed colour, so it no longer
                 ' compares equal to a named colour such as Color.Black.
-                Me.m_Colors(index) = Color.FromArgb(Current.A, Current)
+                Me.m_Colors(index) = System.Drawing.Color.FromArgb(Current.A, Current)
             Next
 
             Me.UpdateProperties(zoom)

@@ -53,5 +53,7 @@ Public Enum Colors
     OutOfPage = 24
     ''' <summary>Link being created</summary>
     CreatingLink = 25
+    PortSelect = 26
+    PortSelectBord = 27
 End Enum
 End Namespace

@@ -32,5 +32,14 @@ Public Enum MouseActions
     RelinkInputPort = 1 << 8
     ''' <summary>Displace (change output port)</summary>
     RelinkOutputPort = 1 << 9
+    LeftBorderSelected = ResizeItemWestSide
+    RightBorderSelected = ResizeItemEastSide
+    TopBorderSelected = ResizeItemNorthSide
+    BottomBorderSelected = ResizeItemSouthSide
+    ResizeLeftSide = ResizeItemWestSide
+    ResizeRightSide = ResizeItemEastSide
+    ResizeBottomSide = ResizeItemSouthSide
+    ResizeTopLeftRightAndBottonSide = ResizeItemWestSide Or ResizeItemEastSide Or ResizeItemNorthSide Or ResizeItemSouthSide
+    LinkItems = LinkInputPort Or LinkOutputPort Or RelinkInputPort Or RelinkOutputPort
 End Enum
 End Namespace

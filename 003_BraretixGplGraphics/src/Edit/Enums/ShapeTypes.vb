@@ -20,5 +20,14 @@ Public Enum ShapeTypes
     Control = 14
     OutGoingTag = 15
     IncomingTag = 16
+    SubRoutine = 17
+    Compound = 18
+    Comment = 19
+    RotateText = 20
+    graphic = 21
+    OtherDrawing = 22
+    OperatorLine = 23
+    [Operator] = 24
+    OperatorWiring = 25
 End Enum
 End Namespace

@@ -121,9 +121,9 @@ Namespace Edit.Formats
             For Each Format As Enums.Formats In System.Enum.GetValues(GetType(Enums.Formats))
                 m_Formats(Format) = Me.GetFormatText
             Next
-            m_Formats(Enums.Formats.Far).Alignment = StringAlignment.Far
-            m_Formats(Enums.Formats.Near).Alignment = StringAlignment.Near
-            m_Formats(Enums.Formats.Centrate).Alignment = StringAlignment.Center
+            m_Formats(Enums.Formats.OutputPort).Alignment = StringAlignment.Far
+            m_Formats(Enums.Formats.InputPort).Alignment = StringAlignment.Near
+            m_Formats(Enums.Formats.Header).Alignment = StringAlignment.Center
         End Sub
 
         ''' <summary>
@@ -152,18 +152,18 @@ Namespace Edit.Formats
             If Not m_Fonts(Enums.Fonts.Prototype) Is Nothing AndAlso Not m_Fonts(Enums.Fonts.Prototype) Is value Then
                 m_Fonts(Enums.Fonts.Prototype).Dispose()
             End If
-            If Not m_Fonts(Enums.Fonts.Regular) Is Nothing Then
-                m_Fonts(Enums.Fonts.Regular).Dispose()
+            If Not m_Fonts(Enums.Fonts.Normal) Is Nothing Then
+                m_Fonts(Enums.Fonts.Normal).Dispose()
             End If
-            If Not m_Fonts(Enums.Fonts.Small) Is Nothing Then
-                m_Fonts(Enums.Fonts.Small).Dispose()
+            If Not m_Fonts(Enums.Fonts.Bold) Is Nothing Then
+                m_Fonts(Enums.Fonts.Bold).Dispose()
             End If
 
             ' The Prototype is stored as given; Regular and Small are new fonts with its name,
             ' Small being the bold variant.
             m_Fonts(Enums.Fonts.Prototype) = value
-            m_Fonts(Enums.Fonts.Regular) = New Font(value.Name, FontSize * _zoom, FontStyle.Regular)
-            m_Fonts(Enums.Fonts.Small) = New Font(value.Name, FontSize * _zoom, FontStyle.Bold)
+            m_Fonts(Enums.Fonts.Normal) = New Font(value.Name, FontSize * _zoom, FontStyle.Regular)
+            m_Fonts(Enums.Fonts.Bold) = New Font(value.Name, FontSize * _zoom, FontStyle.Bold)
         End Sub
 
         Private Function GetFont(ByVal f As Font) As Font

@@ -107,7 +107,7 @@ Public Class PrintDocument
       ' PageSetup must be a DocumentPageSetupInfo, otherwise DirectCast throws here in the
       ' constructor.
       Select Case DirectCast(m_Manager.Document.PageSetup, Model.DocumentPageSetupInfo).PrintZoomOption
-         Case Model.PrintZoomOptions.ZoomScale
+         Case Model.PrintZoomOptions.AdjustToValue
             ' PrintZoomValue is a percentage, so 150 gives 1.5. Zero or negative results are
             ' ignored by the setter, which keeps the last value (1 at first).
             Percent = DirectCast(m_Manager.Document.PageSetup, Model.DocumentPageSetupInfo).PrintZoomValue / 100

@@ -950,7 +950,7 @@ Namespace Edit.Links
                 link.InputPort.MaxUsedIndex = IIf(usedIndex > link.InputPort.MaxUsedIndex, usedIndex, link.InputPort.MaxUsedIndex)
 
             End If
-            Me.UpdateAvailability(p, link.OutputPort.OccupiedValue)
+            Me.UpdateAvailability(p, CType(link.OutputPort, OutputPort).OccupiedValue)
         End Sub
 
         ''' <summary>
@@ -966,7 +966,7 @@ Namespace Edit.Links
         ''' Frees the input port of every link first, then the output port itself.
         ''' </summary>
         Public Sub FreePortAvailability(ByRef outputPort As OutputPort)
-            Dim portLink As Ports.Link
+            Dim portLink As Link
 
             For Each portLink In outputPort.Links
                 Me.FreeInputPort(portLink.InputPort)
@@ -975,7 +975,7 @@ Namespace Edit.Links
         End Sub
 
         Public Sub AllocatePortAvailability(ByRef outputPort As OutputPort)
-            Dim portLink As Ports.Link
+            Dim portLink As Link
 
             For Each portLink In outputPort.Links
                 Me.AllocateInputPort(portLink.InputPort)

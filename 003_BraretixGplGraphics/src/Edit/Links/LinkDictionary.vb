@@ -249,7 +249,7 @@ Namespace Edit.Links
                     ' directly. Exceptions are swallowed so the link is still detached from its
                     ' blocks and ports.
                     If outPort.Manager Is Nothing OrElse Not outPort.Manager.FreeLink(link) Then
-                        m_GlobalManager.Fields.UpdateAvailability(link.Path, GlobalManager.Availability.Free)
+                        m_GlobalManager.Fields.UpdateAvailability(link.Path, Fields.Availability.Unoccupied)
                     End If
                 Catch ex As Exception
                 End Try

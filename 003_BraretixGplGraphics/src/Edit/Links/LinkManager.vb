@@ -706,7 +706,7 @@ Namespace Edit.Links
         ''' A Null path type means there is no passage, and the neighbor is left alone.
         ''' </summary>
         Private Sub CheckRegion(ByVal regionChecked As RegionRectangle, ByVal region As RegionRectangle, ByVal index As Sides, ByRef regionPath As RegionPath)
-            If regionPath.TypeIndex = PathType.Null Then
+            If regionPath.TypeIndex = Enums.RegionPathTypes.NoPathFound Then
                 Return
             End If
 
@@ -722,14 +722,14 @@ Namespace Edit.Links
                 region.Next = regionChecked
                 region.RegionPath = regionPath
                 region.InLocation = Point.Round(region.PathToNext(0))
-                region.OutLocation = regionPath.Path(PointPositions.To)
+                region.OutLocation = regionPath.Point(PointPositions.To)
             Else
                 region.PathLength = regionChecked.PathLength + regionPath.GetPathLength()
                 region.Next = regionChecked
                 region.RegionPath = regionPath
                 region.InLocation = Point.Round(region.PathToNext(0))
                 region.Direction = RegionRectangle.GetDualIndex(index)
-                region.OutLocation = regionPath.Path(PointPositions.To)
+                region.OutLocation = regionPath.Point(PointPositions.To)
             End If
         End Sub
 

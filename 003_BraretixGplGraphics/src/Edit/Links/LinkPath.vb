@@ -100,6 +100,16 @@ Namespace Edit.Links
       End Set
     End Property
 
+    ''' <summary>The child path on a side (the same as Child).</summary>
+    Public Property Item(ByVal index As Enums.Sides) As LinkPath
+      Get
+        Return m_Child(index)
+      End Get
+      Set(value As LinkPath)
+        m_Child(index) = value
+      End Set
+    End Property
+
     Public Property OutputLinkManager As OutputLinkManager
       Get
         Return m_OutputLinkManager

@@ -1841,11 +1841,11 @@ NEXT_CROSSING_PATH:
         ''' </summary>
         Private Function IsMinimumConditional(ByRef couple1 As Couple, ByRef couple2 As Couple) As Boolean
             Select Case couple1.Path.Type
-                Case PathType.Diagonal, PathType.Point, PathType.None
+                Case PathType.Diagonal, PathType.Point, PathType.Invalid
                     Return False
             End Select
             Select Case couple2.Path.Type
-                Case PathType.Diagonal, PathType.Point, PathType.None
+                Case PathType.Diagonal, PathType.Point, PathType.Invalid
                     Return False
             End Select
             If couple2.Path.Type = couple1.Path.Type Then

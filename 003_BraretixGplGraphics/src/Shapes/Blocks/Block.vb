@@ -444,7 +444,7 @@ Namespace Shapes.Blocks
                 Dim rect As New Rectangle(location.X + W, location.Y + imageMargin, cellW, cellHeight)
 
                 '' Drawing header text using default mode
-                Using headerBrush As New SolidBrush(If(Braretix.[Shared].Runtime.CustomizablePropertyManager.Exists(GetType(Block), "HeadTextColor"), Color.FromArgb(255 - Me.BackColor.R, 255 - Me.BackColor.G, 255 - Me.BackColor.B), Me(Edit.Enums.Colors.ShapeFore)))
+                Using headerBrush As New SolidBrush(If(Braretix.[Shared].Runtime.CustomizablePropertyManager.Exists(GetType(Block), "HeadTextColor"), System.Drawing.Color.FromArgb(255 - Me.BackColor.R, 255 - Me.BackColor.G, 255 - Me.BackColor.B), Me(Edit.Enums.Colors.ShapeFore)))
 
                     g.DrawString(Me.GetLogicShape.Name, Me.GlobalManager.FormatManager.Font(Edit.Enums.Fonts.Bold), headerBrush, rect, Me.GlobalManager.FormatManager(Edit.Enums.Formats.Header))
 
@@ -499,7 +499,7 @@ Namespace Shapes.Blocks
 
             Dim rect = Me.GetBounds
             ' A white block would vanish on zoom, so light gray is used instead.
-            Dim zoomColor As Color = If(Me.BackColor.Equals(Color.White), Color.LightGray, Me.BackColor)
+            Dim zoomColor As Color = If(Me.BackColor.Equals(System.Drawing.Color.White), System.Drawing.Color.LightGray, Me.BackColor)
 
             g.DrawRectangle(Me.Pen(zoomColor), rect)
 

@@ -50,7 +50,7 @@ Public Class SingleInput
 
         If Not paintZoom Then
             ' Throws InvalidCastException if the model object does not implement ISingleInput.
-            Dim block1 As ISingleInput = CType(Me.d, ISingleInput)
+            Dim block1 As ISingleInput = CType(Me.LogicObject, ISingleInput)
             Dim area As Drawing.Rectangle = Me.GetClientArea()
 
             ' Only formatted inputs pass through the format manager. Any other input draws
@@ -62,14 +62,14 @@ Public Class SingleInput
                 If GlobalManager.PrintRoundValue = True Then
                     ' Text whose rounded form differs from ft.b is drawn blue, which marks the
                     ' value as rounded on screen.
-                    Dim drawingColor As Drawing.Brush = CType(IIf(ft.FormatedRoundedText <> ft.b, Drawing.Brushes.Blue, GlobalManager.ColorManager.Brush(Enums.Colors.ShapeFore)), Drawing.Brush)
+                    Dim drawingColor As Drawing.Brush = CType(IIf(ft.FormatedRoundedText <> ft._formatedText, Drawing.Brushes.Blue, GlobalManager.ColorManager.Brush(Enums.Colors.ShapeFore)), Drawing.Brush)
                     g.DrawString(ft.FormatedRoundedText,
                                  GlobalManager.FormatManager.Font(Enums.Fonts.Normal),
                                   drawingColor,
                                   area,
                                   GlobalManager.FormatManager(Enums.Formats.SingleField))
                 Else
-                    g.DrawString(ft.b,
+                    g.DrawString(ft._formatedText,
                                  GlobalManager.FormatManager.Font(Enums.Fonts.Normal),
                                  GlobalManager.ColorManager.Brush(Enums.Colors.ShapeFore),
                                  area,

@@ -42,7 +42,7 @@ Public Class SingleOutput
         If Not paintZoom Then
             ' The cast fails with InvalidCastException when the model object is not an
             ' ISingleOutput.
-            Dim block1 As ISingleOutput = CType(Me.d, ISingleOutput)
+            Dim block1 As ISingleOutput = CType(Me.LogicObject, ISingleOutput)
             Dim area As Drawing.Rectangle = Me.GetClientArea()
 
             If TypeOf LogicObject Is IFormattedSingleOutput Then
@@ -51,14 +51,14 @@ Public Class SingleOutput
                 ' With rounding printed, a rounded value that differs from ft.b is drawn blue.
                 ' Otherwise ft.b is drawn in the normal foreground colour.
                 If GlobalManager.PrintRoundValue = True Then
-                    Dim drawingColor As Drawing.Brush = CType(IIf(ft.FormatedRoundedText <> ft.b, Drawing.Brushes.Blue, GlobalManager.ColorManager.Brush(Enums.Colors.ShapeFore)), Drawing.Brush)
+                    Dim drawingColor As Drawing.Brush = CType(IIf(ft.FormatedRoundedText <> ft._formatedText, Drawing.Brushes.Blue, GlobalManager.ColorManager.Brush(Enums.Colors.ShapeFore)), Drawing.Brush)
                     g.DrawString(ft.FormatedRoundedText,
                                  GlobalManager.FormatManager.Font(Enums.Fonts.Normal),
                                  drawingColor,
                                  area,
                                  GlobalManager.FormatManager(Enums.Formats.SingleField))
                 Else
-                    g.DrawString(ft.b,
+                    g.DrawString(ft._formatedText,
                                  GlobalManager.FormatManager.Font(Enums.Fonts.Normal),
                                  GlobalManager.ColorManager.Brush(Enums.Colors.ShapeFore),
                                  area,

@@ -2583,7 +2583,7 @@ Namespace Shapes.Ports
             Dim i As Integer = Me.m_Path.GetLowerBound(0) + 1
             Dim newRectF As System.Drawing.RectangleF
             For j As Integer = i To Me.m_Path.GetUpperBound(0)
-                newRectF = Formats.PointManager.ConvertRectangleFFromLine(Me.m_Path(j - 1), Me.m_Path(j))
+                newRectF = Edit.Formats.PointManager.ConvertRectangleFFromLine(Me.m_Path(j - 1), Me.m_Path(j))
                 Me.m_RectCollection.Add(newRectF)
                 If Math.Abs(Me.m_Path(j - 1).X - Me.m_Path(j).X) < 1 Then
                     Me.m_VerticalRegion.Union(newRectF)
@@ -2607,7 +2607,7 @@ Namespace Shapes.Ports
             Dim i As Integer = Me.m_Path.GetLowerBound(0) + 1
             Dim newRectF As System.Drawing.RectangleF
             For j As Integer = i To Me.m_Path.GetUpperBound(0)
-                newRectF = Formats.PointManager.ConvertRectangleFFromLine(Me.m_Path(j - 1), Me.m_Path(j))
+                newRectF = Edit.Formats.PointManager.ConvertRectangleFFromLine(Me.m_Path(j - 1), Me.m_Path(j))
                 res &= String.Format("region.Union(New RectangleF({1}, {2}, {3}, {4})){0}", System.Environment.NewLine, newRectF.X, newRectF.Y, newRectF.Width, newRectF.Height)
             Next
             Return res

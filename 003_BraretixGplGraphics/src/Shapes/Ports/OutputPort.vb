@@ -129,7 +129,7 @@ Public Class OutputPort
             ' The shadow is offset by (1, 3) and the transform is undone afterwards, so later
             ' drawing is unaffected.
             g.TranslateTransform(+1, +3)
-            Using shadowBrush As Brush = New SolidBrush(Color.FromArgb(255, 140, 140, 140))
+            Using shadowBrush As Brush = New SolidBrush(System.Drawing.Color.FromArgb(255, 140, 140, 140))
                 g.FillPolygon(shadowBrush, ps)
             End Using
             g.TranslateTransform(-1, -3)

@@ -246,7 +246,7 @@ Public MustInherit Class Port
         If GlobalManager.PrintRoundValue Then
             Return DisplayText <> txt.FormatedRoundedText
         Else
-            Return txt.FormattedText <> Me.Value
+            Return txt._formatedText <> Me.Value
         End If
     End Function
 
@@ -259,7 +259,7 @@ Public MustInherit Class Port
             ' Value and DisplayText are set together from ValueFormat, so full and rounded text
             ' always come from the same number.
             Dim txt As FormatManager.FormatedText = GlobalManager.FormatManager.GetFormatedValue(value, ValueFormat, True)
-            m_Value = txt.FormattedText
+            m_Value = txt._formatedText
             Me.DisplayText = txt.FormatedRoundedText
             m_NumericValue = value
         End Set

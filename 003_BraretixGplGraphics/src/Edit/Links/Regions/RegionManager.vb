@@ -215,7 +215,7 @@ Partial Public Class RegionManager
     Next
     If selected IsNot Nothing Then
       For Each side As Sides In System.Enum.GetValues(GetType(Sides))
-        For Each item As RegionRectangle In selected.Sides(side)
+        For Each item As RegionRectangle In selected.Regions(side)
           list.Add(item)
         Next
       Next
@@ -236,8 +236,8 @@ Partial Public Class RegionManager
     While items.Count > 0
       Dim _items As RegionCollection = New RegionCollection(False)
       For Each item As RegionRectangle In items
-        If (item.Sides(Sides.Bottom).Count > 0) Then
-          For Each _item As RegionRectangle In item.Sides(Sides.Bottom)
+        If (item.Regions(Sides.Bottom).Count > 0) Then
+          For Each _item As RegionRectangle In item.Regions(Sides.Bottom)
             list.Add(_item)
             _items.Add(_item)
           Next
@@ -255,8 +255,8 @@ Partial Public Class RegionManager
     While items.Count > 0
       Dim _items As RegionCollection = New RegionCollection(False)
       For Each item As RegionRectangle In items
-        If (item.Sides(Sides.Top).Count > 0) Then
-          For Each _item As RegionRectangle In item.Sides(Sides.Top)
+        If (item.Regions(Sides.Top).Count > 0) Then
+          For Each _item As RegionRectangle In item.Regions(Sides.Top)
             list.Add(_item)
             _items.Add(_item)
           Next
@@ -274,8 +274,8 @@ Partial Public Class RegionManager
     While items.Count > 0
       Dim _items As RegionCollection = New RegionCollection(False)
       For Each item As RegionRectangle In items
-        If (item.Sides(Sides.Top).Count > 0) Then
-          For Each _item As RegionRectangle In item.Sides(Sides.Top)
+        If (item.Regions(Sides.Top).Count > 0) Then
+          For Each _item As RegionRectangle In item.Regions(Sides.Top)
             list.Add(_item)
             _items.Add(_item)
           Next
@@ -299,13 +299,13 @@ Partial Public Class RegionManager
                         ByVal rgBottom As RegionRectangle, _
                         ByVal newRegion As RegionRectangle)
     Dim item As RegionRectangle
-    For Each item In rgTop.Sides(Sides.Top)
-      item.Sides(Sides.Bottom).Remove(rgTop)
+    For Each item In rgTop.Regions(Sides.Top)
+      item.Regions(Sides.Bottom).Remove(rgTop)
       item.AddRegion(Sides.Bottom, newRegion)
       newRegion.AddRegion(Sides.Top, item)
     Next
-    For Each item In rgBottom.Sides(Sides.Bottom)
-      item.Sides(Sides.Top).Remove(rgBottom)
+    For Each item In rgBottom.Regions(Sides.Bottom)
+      item.Regions(Sides.Top).Remove(rgBottom)
       item.AddRegion(Sides.Top, newRegion)
       newRegion.AddRegion(Sides.Bottom, item)
     Next
@@ -368,9 +368,9 @@ Partial Public Class RegionManager
     For Each itemTop As RegionRectangle In list
       ' A link is made only when the top has exactly one Bottom neighbour, so a region that opens
       ' onto several regions below it ends a chain.
-      If itemTop.Sides(Sides.Bottom).Count = 1 Then
+      If itemTop.Regions(Sides.Bottom).Count = 1 Then
         Dim itemBottom As RegionRectangle = _
-            itemTop.Sides(Sides.Bottom).Item(0)
+            itemTop.Regions(Sides.Bottom).Item(0)
         If Me.IsFusionable(itemTop.Bounds, itemBottom.Bounds) Then
           itemTop.Next = itemBottom
           itemBottom.Previous = itemTop

@@ -370,7 +370,7 @@ Namespace Edit.Links.Regions
                                     path = m_Paths.GetPathDefinition([in].X, (rect.X), (rect.X + rect.Width), [in].X, extInt.Y, extInt.Y + extInt.Height, direction, dualSide)
 
                                     If path IsNot Nothing Then
-                                        If path.TypeIndex <> PathTypes.None Then
+                                        If path.TypeIndex <> Enums.RegionPathTypes.NoPathFound Then
                                             ' Tao tuyen duong vuong goc
                                             result = True
                                             path.IsSupperlink = True
