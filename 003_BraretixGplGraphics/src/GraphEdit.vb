@@ -563,7 +563,7 @@ Public Partial Class GraphEdit
     ''' ticks. It is read once, when the instance is built, so a later change of the system
     ''' setting is not seen by this control.
     ''' </summary>
-    Private m_MouseDoubleClickTicks As Long = GetDoubleClickTime() * 10000L
+    Private m_MouseDoubleClickTicks As Long = SystemInformation.DoubleClickTime * 10000L
 
     Friend Property GlobalManager() As Braretix.Gpl.Graphics.Edit.GlobalManager
         Get
