@@ -43,6 +43,18 @@ Partial Public Class GlobalManager
         m_HScrollbar = hScrollbar1
         m_VScrollbar = vScrollbar1
 
+        m_Shapes = New Shapes.ShapeCollection(Me, "Shapes")
+        m_Links = New LinkDictionary(Me, True)
+        m_SelectedShapes = New ShapeSelectCollection("SelectedShapes")
+        m_SelectedLinks = New Links.LinkSelectDictionary(Me)
+        m_InputPorts = New InputPortDictionary()
+        m_OutputPorts = New OutputPortDictionary()
+        m_Regions = New RegionCollection(False)
+        m_Fields = New Links.Fields()
+        m_ShapeChangedBound = New List(Of Shape)
+        m_MouseTouchedLinks = New List(Of Link)
+        m_RelinkItems = New List(Of Link)
+        m_UpdatingOrderShapes = New List(Of Shape)
         m_ColorManager = New Colors.ColorManager(Me)
         m_FormatManager = New Formats.FormatManager(Me)
         m_RegionManager = New Links.Regions.RegionManager(Me)

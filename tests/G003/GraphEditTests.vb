@@ -1,0 +1,38 @@
+Imports System.Drawing
+Imports System.Windows.Forms
+Imports Braretix.Gpl.Graphics
+Imports Braretix.Gpl.Model
+Imports Braretix.Gpl.Model.Shapes.Blocks
+
+''' <summary>A programming sheet with two linked blocks shown in GraphEdit.</summary>
+Public Class GraphEditTests
+
+    <Fact>
+    Public Sub LinkedBlocksOfASheetShowInGraphEdit()
+        Dim sheet As New DrawingDocument("Sheet")
+        Dim source As New Absolute() With {.Location = New Point(100, 100)}
+        Dim target As New Absolute() With {.Location = New Point(400, 160)}
+        sheet.Shapes.Add(source)
+        sheet.Shapes.Add(target)
+        Assert.True(Block.CreateLink(CType(source.OutputPorts(0), IOutputPort), CType(target.InputPorts(0), IInputPort)))
+
+        Using form As New Form() With {.Size = New Size(800, 600)}, edit As New GraphEdit() With {.Dock = DockStyle.Fill}
+            form.Controls.Add(edit)
+            form.Show()
+            edit.Document = sheet
+            Application.DoEvents()
+
+            Assert.NotNull(edit.GetShapeFromLogicalShape(source))
+            Assert.NotNull(edit.GetShapeFromLogicalShape(target))
+            Assert.Equal(1, edit.Links.Count)
+            Dim link = edit.Links(0)
+            Assert.Same(edit.GetPortFromLogicalPort(CType(target.InputPorts(0), IPort)), link.InputPort)
+            Assert.Same(edit.GetPortFromLogicalPort(CType(source.OutputPorts(0), IPort)), link.OutputPort)
+
+            Using image As New Bitmap(edit.Width, edit.Height)
+                edit.DrawToBitmap(image, New Rectangle(Point.Empty, image.Size))
+            End Using
+        End Using
+    End Sub
+
+End Class
