@@ -62,7 +62,7 @@ Namespace Edit
 
 #Region "Public"
 
-      Protected Property Logger As NLog.Logger
+      Protected Property Logger As NLog.Logger = NLog.LogManager.GetLogger(Utils.LoggerNameProvider.Edit)
 
       Public ReadOnly Property PaintPort() As Boolean
          Get
