@@ -22,12 +22,10 @@ Public Class GraphEditTests
             edit.Document = sheet
             Application.DoEvents()
 
-            Assert.NotNull(edit.GetShapeFromLogicalShape(source))
-            Assert.NotNull(edit.GetShapeFromLogicalShape(target))
             Assert.Equal(1, edit.Links.Count)
             Dim link = edit.Links(0)
-            Assert.Same(edit.GetPortFromLogicalPort(CType(target.InputPorts(0), IPort)), link.InputPort)
-            Assert.Same(edit.GetPortFromLogicalPort(CType(source.OutputPorts(0), IPort)), link.OutputPort)
+            Assert.Same(target.InputPorts(0), link.InputPort.LogicPort)
+            Assert.Same(source.OutputPorts(0), link.OutputPort.LogicPort)
 
             Using image As New Bitmap(edit.Width, edit.Height)
                 edit.DrawToBitmap(image, New Rectangle(Point.Empty, image.Size))

@@ -395,7 +395,7 @@ Namespace Edit
             End If
         End Sub
 
-        Private Sub MouseAtRegion(e As MouseEventArgs)
+        Private Sub MouseAtRegion(e As System.Windows.Forms.MouseEventArgs)
             Dim vNewResult As MouseRegionEventArgs = GetRegionType(e, True)
             ' With branch code hidden, any hit that includes Left or Right becomes InSide, so no
             ' horizontal resize cursor appears. This covers corners too: TopLeft = 5 contains
