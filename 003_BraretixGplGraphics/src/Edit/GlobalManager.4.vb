@@ -20,6 +20,7 @@ Imports Link = Braretix.Gpl.Graphics.Shapes.Ports.Link
 Imports OutputPort = Braretix.Gpl.Graphics.Shapes.Ports.OutputPort
 Imports Port = Braretix.Gpl.Graphics.Shapes.Ports.Port
 Imports LinkCreatingEventArgs = Braretix.Gpl.Graphics.Edit.Events.LinkCreatingEventArgs
+Imports MouseEventArgs = System.Windows.Forms.MouseEventArgs
 
 Namespace Edit
 Partial Public Class GlobalManager

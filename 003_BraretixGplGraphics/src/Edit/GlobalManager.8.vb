@@ -14,6 +14,7 @@ Imports Braretix.Shared.Collections
 Imports Braretix.Gpl.Graphics.Utils
 Imports NLog
 Imports Link = Braretix.Gpl.Graphics.Shapes.Ports.Link
+Imports MouseEventArgs = System.Windows.Forms.MouseEventArgs
 
 Namespace Edit
     Partial Public Class GlobalManager

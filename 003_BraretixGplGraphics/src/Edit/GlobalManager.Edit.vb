@@ -8,6 +8,7 @@ Imports Braretix.Gpl.Graphics.Edit.Links
 Imports Braretix.Gpl.Graphics.Edit.Enums
 Imports Braretix.Gpl.Graphics.Edit.Links.Regions
 Imports Braretix.Gpl.Graphics.Edit.Events
+Imports MouseEventArgs = System.Windows.Forms.MouseEventArgs
 Namespace Edit
 Partial Public Class GlobalManager
     Implements IDisposable

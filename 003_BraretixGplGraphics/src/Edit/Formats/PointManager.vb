@@ -4,6 +4,7 @@ Imports Braretix.Gpl.Graphics.Edit.Enums
 Imports Braretix.Gpl.Model
 Imports Braretix.Gpl.Graphics.Edit.Events
 Imports NLog
+Imports MouseEventArgs = System.Windows.Forms.MouseEventArgs
 
 Namespace Edit.Formats
     ''' <summary>
