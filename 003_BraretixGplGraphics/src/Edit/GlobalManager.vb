@@ -72,7 +72,7 @@ Namespace Edit
 
         Private m_KeyUpHandler As KeyEventHandler
 
-        Private m_Percent As Single
+        Private m_Percent As Single = 1
 
         Private m_IsMouseMoveSelectedOn As Boolean 'True if the mouse move action is down
 
@@ -80,7 +80,7 @@ Namespace Edit
 
         Private m_IsMouseMoveOn As Boolean
 
-        Private m_MouseEventHolder As MouseRegionEventArgs
+        Private m_MouseEventHolder As New MouseRegionEventArgs(MouseInShape.OutSide, Nothing)
         Private m_MouseAction As MouseActions
         Private m_BlockRounder As Int32
 
