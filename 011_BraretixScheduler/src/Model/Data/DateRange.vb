@@ -186,7 +186,7 @@ Namespace Model.Data
 		''' Returns only DateInvalid, DateExpired or DateInactivate. Expiry depends on EndDate
 		''' alone.
 		''' </summary>
-		Public Overridable Function GetDateStatus(day As DateTime) As Enums.ItemStats
+		Public Overridable Function GetDateStatus(day As Date) As Enums.ItemStats
 			If Not Tool.Date.IsDateRangeValid(StartDate, EndDate, False) Then
 				Return Enums.ItemStats.DateInvalid
 			End If
@@ -210,7 +210,7 @@ Namespace Model.Data
         Public Shared Sub WriteDeviceFormatDateRangeXmlNode(ByVal value As Braretix.Network.Data.Bacnet.DateRange, ByVal parentNode As System.Xml.XmlElement, ByVal name As String)
             Dim DateRangeNode As System.Xml.XmlElement
             ' The XML form nests both dates under a new element called name.
-            DateRangeNode = Tool.Text.AddXmlNode(parentNode, name)
+            DateRangeNode = Tool.Text.AddXmlNode(parentNode, name, Nothing)
             Tool.Text.AddXmlNode(DateRangeNode, "StartDate", DateInfo.GetDeviceFormatDateText(value.StartDate))
             Tool.Text.AddXmlNode(DateRangeNode, "EndDate", DateInfo.GetDeviceFormatDateText(value.EndDate))
 

@@ -23,7 +23,7 @@ Namespace PlatForms.Bacnet
         Inherits PlatForm
 
 #Region "Private Fields"
-        Private m_DateOfLastStateRefresh As DateTime
+        Private m_DateOfLastStateRefresh As Date
         Private m_CurrentRefreshStateTask As Task
 #End Region
 
@@ -195,13 +195,13 @@ Namespace PlatForms.Bacnet
         ''' <summary>
         ''' Convert appointment item to bacnet time values.
         ''' </summary>
-        Friend Overrides Function AppointmentToTimeValues(ByVal owner As Model.Data.Schedule, ByVal item As DCAppointment, ByVal defaultValue As Object, valueType As Type, ByVal referenceDay As Date, ByVal bound As MultipleItems(Of Interval, DateTime)) As MultipleItems(Of Interval, Model.Data.TimeValue)
+        Friend Overrides Function AppointmentToTimeValues(ByVal owner As Model.Data.Schedule, ByVal item As DCAppointment, ByVal defaultValue As Object, valueType As Type, ByVal referenceDay As Date, ByVal bound As MultipleItems(Of Interval, Date)) As MultipleItems(Of Interval, Model.Data.TimeValue)
             ' The subject is converted before the interval check. Start and end both carry this
             ' same value.
             Dim objValue = ToValue(item.Subject, valueType)
             CheckDateIntervalInDay(item, referenceDay, bound)
 
-            Dim bacnetTimeValues As New MultipleItems(Of Interval, TimeValue)(Parameters(Interval.Start, Interval.End), Parameters(Of TimeValue)(
+            Dim bacnetTimeValues As New MultipleItems(Of Interval, Model.Data.TimeValue)(Parameters(Interval.Start, Interval.End), Parameters(Of Model.Data.TimeValue)(
                     New BacnetTimeValue(owner, item.StartDateTime, objValue),
                     New BacnetTimeValue(owner, item.EndDateTime, objValue)))
             SetDefaultValue(bacnetTimeValues, defaultValue, valueType)
@@ -209,7 +209,7 @@ Namespace PlatForms.Bacnet
         End Function
 
 
-        Friend Overrides Function SpecialDayEventItemToSpecialEvent(ByVal owner As Model.Data.Schedule, ByVal value As SpecialDayEventItem, ByVal defaultValue As Object, valueType As Type, ByVal referenceDay As Date, ByVal bound As MultipleItems(Of Interval, DateTime)) As Model.Data.SpecialEvent
+        Friend Overrides Function SpecialDayEventItemToSpecialEvent(ByVal owner As Model.Data.Schedule, ByVal value As SpecialDayEventItem, ByVal defaultValue As Object, valueType As Type, ByVal referenceDay As Date, ByVal bound As MultipleItems(Of Interval, Date)) As Model.Data.SpecialEvent
             Dim bacnetEvent As New BacnetSpecialEvent(owner)
             Select Case value.DataType
                 Case RecurringType.Date
@@ -250,7 +250,7 @@ Namespace PlatForms.Bacnet
             ' The refresh is throttled in two ways: at most once per
             ' DeviceStateRefreshThrottleInterval milliseconds, and never while an earlier refresh
             ' task is still running.
-            If DateTime.Now.Subtract(m_DateOfLastStateRefresh).TotalMilliseconds > DeviceStateRefreshThrottleInterval AndAlso (m_CurrentRefreshStateTask Is Nothing OrElse m_CurrentRefreshStateTask.IsCompleted) Then
+            If Date.Now.Subtract(m_DateOfLastStateRefresh).TotalMilliseconds > DeviceStateRefreshThrottleInterval AndAlso (m_CurrentRefreshStateTask Is Nothing OrElse m_CurrentRefreshStateTask.IsCompleted) Then
                 If m_CurrentRefreshStateTask IsNot Nothing Then
                     m_CurrentRefreshStateTask.Dispose()
                 End If
@@ -270,7 +270,7 @@ Namespace PlatForms.Bacnet
                                                          End If
                                                      End Sub)
                 ' The timestamp marks when the refresh started, not when it finished.
-                m_DateOfLastStateRefresh = DateTime.Now
+                m_DateOfLastStateRefresh = Date.Now
             End If
             ' The checks run in order: a closed connection, then database offline, then the BACnet
             ' state. Without a BACnet service the result is False.
