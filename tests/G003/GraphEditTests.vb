@@ -27,6 +27,9 @@ Public Class GraphEditTests
             Assert.Same(target.InputPorts(0), link.InputPort.LogicPort)
             Assert.Same(source.OutputPorts(0), link.OutputPort.LogicPort)
 
+            Dim bounds = edit.GetPortFromLogicalPort(CType(target.InputPorts(0), IPort)).GetBounds()
+            Assert.Same(target.InputPorts(0), edit.GetPortAt(New Point(bounds.X + bounds.Width \ 2, bounds.Y + bounds.Height \ 2)))
+
             Using image As New Bitmap(edit.Width, edit.Height)
                 edit.DrawToBitmap(image, New Rectangle(Point.Empty, image.Size))
             End Using
