@@ -19,6 +19,7 @@ Imports Braretix.Gpl.Model.Shapes
 Imports Braretix.Shared.Collections.Generic
 Imports Braretix.Gpl.Model.Creators
 Imports Braretix.Gpl.Graphics.Utils
+Imports Shape = Braretix.Gpl.Graphics.Shapes.Shape
 
 Namespace Edit
 
@@ -42,6 +43,18 @@ Partial Public Class GlobalManager
         m_HScrollbar = hScrollbar1
         m_VScrollbar = vScrollbar1
 
+        m_Shapes = New Shapes.ShapeCollection(Me, "Shapes")
+        m_Links = New LinkDictionary(Me, True)
+        m_SelectedShapes = New ShapeSelectCollection("SelectedShapes")
+        m_SelectedLinks = New Links.LinkSelectDictionary(Me)
+        m_InputPorts = New InputPortDictionary()
+        m_OutputPorts = New OutputPortDictionary()
+        m_Regions = New RegionCollection(False)
+        m_Fields = New Links.Fields()
+        m_ShapeChangedBound = New List(Of Shape)
+        m_MouseTouchedLinks = New List(Of Link)
+        m_RelinkItems = New List(Of Link)
+        m_UpdatingOrderShapes = New List(Of Shape)
         m_ColorManager = New Colors.ColorManager(Me)
         m_FormatManager = New Formats.FormatManager(Me)
         m_RegionManager = New Links.Regions.RegionManager(Me)
@@ -307,7 +320,7 @@ Partial Public Class GlobalManager
         ' an empty region, which the caller disposes.
         Dim shapeRegion As New Region
         shapeRegion.MakeEmpty()
-        For Each shape In shapes
+        For Each shape As Shape In shapes
             shapeRegion.Union(shape.GetBounds)
         Next
 
@@ -423,7 +436,7 @@ Partial Public Class GlobalManager
         If IsObjectValid(MouseRegionEventArgs.Object) Then
             Select Case mouseRegion.Index
                 Case MouseInShape.InputPort
-                    If TypeOf obj Is Ports.InputPort Then
+                    If TypeOf obj Is InputPort Then
                         ' The update and manual-selection mode wrap the change so the new link
                         ' selection is painted once, by EndUpdate.
                         Me.BeginUpdate()
@@ -455,7 +468,7 @@ Partial Public Class GlobalManager
                     Exit Sub
                 Case MouseInShape.OutputPort
 
-                    If TypeOf obj Is Ports.OutputPort Then
+                    If TypeOf obj Is OutputPort Then
                         Me.BeginUpdate()
                         Me.SelectedLinks.Manual = True
                         Dim areaPort As MouseInShape = m_MouseEventHolder.Index And Not MouseInShape.CreatingRegionLeftInput

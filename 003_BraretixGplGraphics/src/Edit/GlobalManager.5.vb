@@ -17,6 +17,9 @@ Imports Braretix.Gpl.Model.Shapes.Blocks
 Imports Braretix.Shared.Collections
 Imports Enums = Braretix.Gpl.Graphics.Edit.Enums
 Imports MouseEventArgs = System.Windows.Forms.MouseEventArgs
+Imports Shape = Braretix.Gpl.Graphics.Shapes.Shape
+Imports Block = Braretix.Gpl.Graphics.Shapes.Blocks.Block
+Imports Link = Braretix.Gpl.Graphics.Shapes.Ports.Link
 
 Namespace Edit
 Partial Public Class GlobalManager
@@ -150,7 +153,7 @@ Partial Public Class GlobalManager
 
             ' HitTestIndex is tested as a bit flag; only a hit on the body counts, whatever other
             ' flags are set.
-            If (shape.MouseAtRegion(e).Index And HitTestIndex.Body) > 0 Then
+            If (shape.MouseAtRegion(e).Index And MouseInShape.InSide) > 0 Then
                 m_IsManual = True
                 m_Shapes.BringToFront(shape)
                 m_IsManual = False

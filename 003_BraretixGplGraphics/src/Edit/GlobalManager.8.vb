@@ -13,6 +13,8 @@ Imports Braretix.Gpl.Graphics.Shapes
 Imports Braretix.Shared.Collections
 Imports Braretix.Gpl.Graphics.Utils
 Imports NLog
+Imports Link = Braretix.Gpl.Graphics.Shapes.Ports.Link
+Imports MouseEventArgs = System.Windows.Forms.MouseEventArgs
 
 Namespace Edit
     Partial Public Class GlobalManager
@@ -394,7 +396,7 @@ Namespace Edit
             End If
         End Sub
 
-        Private Sub MouseAtRegion(e As MouseEventArgs)
+        Private Sub MouseAtRegion(e As System.Windows.Forms.MouseEventArgs)
             Dim vNewResult As MouseRegionEventArgs = GetRegionType(e, True)
             ' With branch code hidden, any hit that includes Left or Right becomes InSide, so no
             ' horizontal resize cursor appears. This covers corners too: TopLeft = 5 contains

@@ -12,6 +12,9 @@ Imports Braretix.Gpl.Graphics.Edit.Images
 Imports Braretix.Gpl.Graphics.Edit.Colors
 Imports Braretix.Gpl.Model.Shapes.Blocks
 Imports Braretix.Gpl.Graphics.Shapes.Ports
+Imports InputPort = Braretix.Gpl.Graphics.Shapes.Ports.InputPort
+Imports Link = Braretix.Gpl.Graphics.Shapes.Ports.Link
+Imports OutputPort = Braretix.Gpl.Graphics.Shapes.Ports.OutputPort
 
 Namespace Edit
     Partial Public Class GlobalManager
@@ -69,7 +72,7 @@ Namespace Edit
 
         Private m_KeyUpHandler As KeyEventHandler
 
-        Private m_Percent As Single
+        Private m_Percent As Single = 1
 
         Private m_IsMouseMoveSelectedOn As Boolean 'True if the mouse move action is down
 
@@ -77,7 +80,7 @@ Namespace Edit
 
         Private m_IsMouseMoveOn As Boolean
 
-        Private m_MouseEventHolder As MouseRegionEventArgs
+        Private m_MouseEventHolder As New MouseRegionEventArgs(MouseInShape.OutSide, Nothing)
         Private m_MouseAction As MouseActions
         Private m_BlockRounder As Int32
 
