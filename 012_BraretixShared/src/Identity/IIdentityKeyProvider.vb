@@ -40,8 +40,21 @@ Namespace Identity
     End Interface
 
     Public Interface INumberBasedIdentification
+        Inherits IIndexBasedIdentification
 
         ReadOnly Property Number As Integer
+
+    End Interface
+
+    Public Interface ISimpleIdentification
+
+        Property Name As String
+
+    End Interface
+
+    Public Interface IIndexBasedIdentification
+
+        ReadOnly Property Index As Integer
 
     End Interface
 End Namespace

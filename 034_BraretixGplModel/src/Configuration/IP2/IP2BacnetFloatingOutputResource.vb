@@ -70,14 +70,14 @@ Namespace Configuration.IP2
         ''' <summary>
         ''' Gives an empty list, never Nothing, when no request can be built.
         ''' </summary>
-        Public Function ProvideWriteRequests() As List(Of IP2ConfigurationRequest) Implements IIP2ConfigurationProvider.ProvideWriteRequests
+        Public Function ProvideWriteRequests() As List(Of IP2ConfigurationRequest) Implements IIP2Resource.ProvideWriteRequests
             Dim list As New List(Of IP2ConfigurationRequest)
             Dim req = CreateDeviceConfigurationWriteRequest(Me)
             If req IsNot Nothing Then list.Add(req)
             Return list
         End Function
 
-        Public Function ProvideReadRequests() As List(Of IP2ConfigurationRequest) Implements IIP2ConfigurationProvider.ProvideReadRequests
+        Public Function ProvideReadRequests() As List(Of IP2ConfigurationRequest) Implements IIP2Resource.ProvideReadRequests
             Dim list As New List(Of IP2ConfigurationRequest)
             Dim req = CreateDeviceConfigurationReadRequest(Me)
             If req IsNot Nothing Then list.Add(req)

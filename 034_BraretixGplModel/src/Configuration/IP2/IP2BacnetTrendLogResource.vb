@@ -144,7 +144,7 @@ Public Class IP2BacnetTrendLogResource : Inherits BacnetIPTrendLogResource : Imp
    ''' <summary>
    ''' Returns at most one request. The list is empty when no write request is produced.
    ''' </summary>
-   Public Function ProvideWriteRequests() As List(Of IP2ConfigurationRequest) Implements IP2ObjectResourceInternal.ProvideWriteRequests
+   Public Function ProvideWriteRequests() As List(Of IP2ConfigurationRequest) Implements IIP2Resource.ProvideWriteRequests
       Dim requests As New List(Of IP2ConfigurationRequest)
       Dim req As IP2ConfigurationRequest
 
@@ -159,7 +159,7 @@ Public Class IP2BacnetTrendLogResource : Inherits BacnetIPTrendLogResource : Imp
    ''' <summary>
    ''' Returns at most one request. The list is empty when no read request is produced.
    ''' </summary>
-   Public Function ProvideReadRequests() As List(Of IP2ConfigurationRequest) Implements IP2ObjectResourceInternal.ProvideReadRequests
+   Public Function ProvideReadRequests() As List(Of IP2ConfigurationRequest) Implements IIP2Resource.ProvideReadRequests
       Dim requests As New List(Of IP2ConfigurationRequest)
       Dim req As IP2ConfigurationRequest
 
@@ -174,7 +174,7 @@ Public Class IP2BacnetTrendLogResource : Inherits BacnetIPTrendLogResource : Imp
    ''' <summary>
    ''' Returns at most one request. The list is empty when no delete request is produced.
    ''' </summary>
-   Public Function ProvideDeleteRequests() As List(Of IP2ConfigurationRequest) Implements IP2ObjectResourceInternal.ProvideDeleteRequests
+   Public Function ProvideDeleteRequests() As List(Of IP2ConfigurationRequest) Implements IIP2Resource.ProvideDeleteRequests
       Dim requests As New List(Of IP2ConfigurationRequest)
       Dim req As IP2ConfigurationRequest
 

@@ -228,7 +228,7 @@ Namespace Configuration.IP2
         ''' Each Provide method returns an empty list, never Nothing, when no device request is
         ''' produced.
         ''' </summary>
-        Function ProvideWriteRequests() As List(Of IP2ConfigurationRequest) Implements IIP2ConfigurationProvider.ProvideWriteRequests
+        Function ProvideWriteRequests() As List(Of IP2ConfigurationRequest) Implements IIP2Resource.ProvideWriteRequests
             Dim requests As New List(Of IP2ConfigurationRequest)
 #Region " Devices "
             Dim internalDeviceRequest As IP2ConfigurationRequest = IP2ResourceExtensions.CreateDeviceConfigurationWriteRequest(Me)
@@ -239,7 +239,7 @@ Namespace Configuration.IP2
             Return requests
         End Function
 
-        Function ProvideReadRequests() As List(Of IP2ConfigurationRequest) Implements IIP2ConfigurationProvider.ProvideReadRequests
+        Function ProvideReadRequests() As List(Of IP2ConfigurationRequest) Implements IIP2Resource.ProvideReadRequests
             Dim requests As New List(Of IP2ConfigurationRequest)
 #Region " Devices "
             Dim internalDeviceRequest As IP2ConfigurationRequest = IP2ResourceExtensions.CreateDeviceConfigurationReadRequest(Me)
@@ -250,7 +250,7 @@ Namespace Configuration.IP2
             Return requests
         End Function
 
-        Function ProvideDeleteRequests() As List(Of IP2ConfigurationRequest) Implements IIP2ConfigurationProvider.ProvideDeleteRequests
+        Function ProvideDeleteRequests() As List(Of IP2ConfigurationRequest) Implements IIP2Resource.ProvideDeleteRequests
             Dim requests As New List(Of IP2ConfigurationRequest)
 #Region " Devices "
             Dim internalDeviceRequest As IP2ConfigurationRequest = IP2ResourceExtensions.CreateDeviceConfigurationDeleteRequest(Me)

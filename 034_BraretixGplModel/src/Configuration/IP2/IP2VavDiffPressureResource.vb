@@ -254,7 +254,7 @@ Public Class IP2VavDiffPressureResource : Inherits BacnetIPVavDiffPressureResour
 #End Region
 #Region "DeviceObject Synchronization"
 
-   Public Function ProvideWriteRequests() As List(Of IP2ConfigurationRequest) Implements IP2ObjectResourceInternal.ProvideWriteRequests
+   Public Function ProvideWriteRequests() As List(Of IP2ConfigurationRequest) Implements IIP2Resource.ProvideWriteRequests
       Dim requests As New List(Of IP2ConfigurationRequest)
       Dim req As IP2ConfigurationRequest
 
@@ -266,7 +266,7 @@ Public Class IP2VavDiffPressureResource : Inherits BacnetIPVavDiffPressureResour
       Return requests
    End Function
 
-   Public Function ProvideReadRequests() As List(Of IP2ConfigurationRequest) Implements IP2ObjectResourceInternal.ProvideReadRequests
+   Public Function ProvideReadRequests() As List(Of IP2ConfigurationRequest) Implements IIP2Resource.ProvideReadRequests
       Dim requests As New List(Of IP2ConfigurationRequest)
       Dim req As IP2ConfigurationRequest
 
@@ -278,7 +278,7 @@ Public Class IP2VavDiffPressureResource : Inherits BacnetIPVavDiffPressureResour
       Return requests
    End Function
 
-   Public Function ProvideDeleteRequests() As List(Of IP2ConfigurationRequest) Implements IP2ObjectResourceInternal.ProvideDeleteRequests
+   Public Function ProvideDeleteRequests() As List(Of IP2ConfigurationRequest) Implements IIP2Resource.ProvideDeleteRequests
       Dim requests As New List(Of IP2ConfigurationRequest)
       Dim req As IP2ConfigurationRequest
 
