@@ -14,8 +14,7 @@ Namespace Identity
     ''' An object whose key must stay unique among its siblings.
     ''' </summary>
     Public Interface IIdentityKeyDriven
-
-        ReadOnly Property IdentityFamily As String
+        Inherits IIdentityKeyProvider
 
         Sub ValidateKey()
         Function GetKeySiblings() As List(Of IIdentityKeyDriven)

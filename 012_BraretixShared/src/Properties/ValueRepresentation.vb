@@ -19,6 +19,24 @@ Namespace Properties
     AsString
     AsHex
     ''' <summary>
+    ''' Forms the IP2 model's resources ask for; the writers treat them as the default form.
+    ''' </summary>
+    UnitFreeUnsigned
+    Normal
+    Capability
+    NetworkConfigValue
+    Raw
+    Configuration
+    Configured
+    Enable
+    None
+    [ReadOnly]
+    RangeRepresentation
+    STR
+    [WriteOnly]
+    [Default]
+    Hexadecimal
+    ''' <summary>
     ''' Forms the model's view models ask for; the writers treat them as the default form.
     ''' </summary>
     Attribute

@@ -17,6 +17,24 @@ Public Enum ResourceMode
     None                            = 0
 
     ''' <summary>
+    ''' Modes the IP2 resources name. No file settles their values: each takes its own bit from
+    ''' 2 ^ 17 up, above every mode the IP resources name.
+    ''' </summary>
+    Off                             = 2 ^ 17
+    [ReadOnly]                      = 2 ^ 18
+    AllowsMultipleInstances         = 2 ^ 19
+    DisplayUsage                    = 2 ^ 20
+    IsNotApplicationResource        = 2 ^ 21
+    ShowIncomingRelations           = 2 ^ 22
+    DesignInstallerDetail           = 2 ^ 23
+    DesignInstallerSummary          = 2 ^ 24
+    Equipment                       = 2 ^ 25
+    Runtime                         = 2 ^ 26
+    SupportTool                     = 2 ^ 27
+    Template                        = 2 ^ 28
+    V0V2                            = 2 ^ 29
+
+    ''' <summary>
     ''' Allows multiple index for the same name of resource
     ''' </summary>
     ''' <remarks>

@@ -113,7 +113,7 @@ Namespace Configuration.IP2
 		''' <item><term>BToA</term><description>Initialize property of element A with value from property of element B</description></item>
 		''' </list>
 		''' </summary>
-		<System.ComponentModel.DefaultValue(BindingSynchronizationDirection.AToB)>
+		<System.ComponentModel.DefaultValue(BindingSynchronizationDirection.FromAToB)>
 		Public Overridable ReadOnly Property InitDirection As GenericProperty(Of BindingSynchronizationDirection)
 			Get
 				Return DirectCast(Properties("InitDirection"), GenericProperty(Of BindingSynchronizationDirection))

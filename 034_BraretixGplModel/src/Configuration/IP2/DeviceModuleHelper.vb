@@ -199,7 +199,7 @@ Namespace Configuration.IP2
         End Property
 
 #End Region
-        Public ReadOnly Property Logger As Logger Implements IReadableObject.Logger
+        Public ReadOnly Property Logger As Logger
             Get
                 Return _Logger
             End Get

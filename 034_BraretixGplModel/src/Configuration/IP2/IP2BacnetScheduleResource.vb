@@ -50,7 +50,7 @@ Namespace Configuration.IP2
 			End Get
 		End Property
 
-		Public ReadOnly Property IdentityFamily As String Implements IIdentityKeyFamilyDriven.IdentityFamily
+		Public ReadOnly Property IdentityFamily As String Implements IIdentityKeyDriven.IdentityFamily
 			Get
 				Return GetType(BacnetIPObjectResource).Name
 			End Get

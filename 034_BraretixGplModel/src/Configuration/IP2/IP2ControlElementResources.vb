@@ -174,7 +174,7 @@ Namespace Configuration.IP2
       ''' Browsable(False) hides Tags from property grids. The value is the base property unchanged.
       ''' </summary>
       <Browsable(False)>
-      Public Overrides ReadOnly Property Tags As GenericProperty(Of ObjectPropertyContainerCollection(Of TagComponent)) Implements IIP2Resource.Tags
+      Public Overrides ReadOnly Property Tags As GenericProperty(Of ObjectPropertyContainerCollection(Of TagComponent))
          Get
             Return MyBase.Tags
          End Get
@@ -424,7 +424,7 @@ Namespace Configuration.IP2
       End Property
 
       <Browsable(False)>
-      Public Overrides ReadOnly Property Tags As GenericProperty(Of ObjectPropertyContainerCollection(Of TagComponent)) Implements IIP2Resource.Tags
+      Public Overrides ReadOnly Property Tags As GenericProperty(Of ObjectPropertyContainerCollection(Of TagComponent))
          Get
             Return MyBase.Tags
          End Get
@@ -687,7 +687,7 @@ Namespace Configuration.IP2
       End Property
 
       <Browsable(False)>
-      Public Overrides ReadOnly Property Tags As GenericProperty(Of ObjectPropertyContainerCollection(Of TagComponent)) Implements IIP2Resource.Tags
+      Public Overrides ReadOnly Property Tags As GenericProperty(Of ObjectPropertyContainerCollection(Of TagComponent))
          Get
             Return MyBase.Tags
          End Get

@@ -87,7 +87,7 @@ Public Class IP2ControlNumericVariableResource
     <Category("General")>
     <DisplayName("Units")>
     <ValueRepresentation(ValueRepresentation.Enumeration)>
-    <DefaultValue(EngineeringUnits.Unitless)>
+    <DefaultValue(EngineeringUnits.NoUnits)>
     Public ReadOnly Property ObjectUnit As GenericProperty(Of EngineeringUnits)
         Get
             Return CType(Properties("ObjectUnit"), GenericProperty(Of EngineeringUnits))
@@ -249,7 +249,7 @@ Public Class IP2ControlNumericVariableResource
     Private Sub UpdateResourceFormatFromObjectUnit()
         ' Unitless maps to no format at all, which makes formatted values fall back to the plain
         ' Single output.
-        If Me.ObjectUnit.Value = EngineeringUnits.Unitless Then
+        If Me.ObjectUnit.Value = EngineeringUnits.NoUnits Then
             Me.ResourceFormat = Nothing
             Return
         End If
@@ -358,7 +358,7 @@ Public Class IP2ControlNumericVariableResource
 
 #Region "IPresentValueHolder Members"
 
-    Public Overloads Function GetPresentValue() As Single Implements IIP2Resource.GetPresentValue
+    Public Overloads Function GetPresentValue() As Single
         Dim request = DeviceRestComponent.GetComponentRequestFromName(DirectCast(Me.Project.DevicePlatform, IP2Platform),
                                                                       "ControlNumericVariable",
                                                                       "GetValue")
@@ -379,7 +379,7 @@ Public Class IP2ControlNumericVariableResource
         Return value
     End Function
 
-    Public Overloads Sub SetPresentValue(value As Single) Implements IIP2Resource.SetPresentValue
+    Public Overloads Sub SetPresentValue(value As Single)
         Dim request = DeviceRestComponent.GetComponentRequestFromName(DirectCast(Me.Project.DevicePlatform, IP2Platform),
                                                                       "ControlNumericVariable",
                                                                       "SetValue")

@@ -11,16 +11,8 @@ Namespace Configuration.IP2
   ''' Matches the parameters type and its subclasses. It adds nothing beyond the component
   ''' provider's attributes.
   ''' </summary>
-  Class IP2DaliControlGearDiscoveryRequestParametersJsonAttributeProvider
+  Partial Class IP2DaliControlGearDiscoveryRequestParametersJsonAttributeProvider
     Inherits ComponentJsonAttributeProvider
-
-#Region "IObjectJsonWriterAttributesProvider"
-
-    Public Overloads Overrides Function CanProvide(objectType As Type) As Boolean
-      Return GetType(IP2DaliControlGearDiscoveryRequestParameters).IsAssignableFrom(objectType)
-    End Function
-
-#End Region
 
   End Class
 

@@ -42,7 +42,7 @@ Namespace Configuration.IP2
 
 #End Region
 
-        Public ReadOnly Property Logger As Logger Implements IReadableObject.Logger
+        Public ReadOnly Property Logger As Logger
             Get
                 Return _Logger
             End Get
@@ -296,7 +296,7 @@ Namespace Configuration.IP2
 
 #End Region
 
-        Public ReadOnly Property Logger As Logger Implements IReadableObject.Logger
+        Public ReadOnly Property Logger As Logger
             Get
                 Return _Logger
             End Get
@@ -432,7 +432,7 @@ Namespace Configuration.IP2
     ''' Hides Name from the JSON and renames ModuleId to "module" and DiscoverType to
     ''' "discover-type".
     ''' </summary>
-    Public Class IP2DaliControlGearDiscoveryRequestParametersJsonAttributeProvider
+    Partial Public Class IP2DaliControlGearDiscoveryRequestParametersJsonAttributeProvider
         Inherits ComponentJsonAttributeProvider
 
         Public Overrides Function CanProvide(objectType As Type) As Boolean

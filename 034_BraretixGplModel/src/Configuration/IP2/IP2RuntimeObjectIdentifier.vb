@@ -25,7 +25,7 @@ Namespace Configuration.IP2
 		''' The object type
 		''' </summary>
 		<ValueRepresentation(ValueRepresentation.STR)>
-		<System.ComponentModel.DefaultValue(IP2RuntimeObjectType.Unknown)>
+		<System.ComponentModel.DefaultValue(IP2RuntimeObjectType.Undefined)>
 		Public ReadOnly Property Type As GenericProperty(Of IP2RuntimeObjectType)
 			Get
 				Return DirectCast(Properties("Type"), GenericProperty(Of IP2RuntimeObjectType))

@@ -83,7 +83,7 @@ Namespace Configuration.IP2
         ''' Uses the BacnetIPObjectResource type name rather than this class's name, so identity
         ''' keys share the plain BACnet IP object family.
         ''' </summary>
-        ReadOnly Property IdentityFamily As String Implements IIP2Resource.IdentityFamily
+        ReadOnly Property IdentityFamily As String Implements IIdentityKeyDriven.IdentityFamily
             Get
                 Return GetType(BacnetIPObjectResource).Name
             End Get

@@ -77,7 +77,7 @@ Namespace Configuration.IP2
 		''' <summary>
 		''' Uses the concrete type name, so a subclass would get a family of its own.
 		''' </summary>
-		Public ReadOnly Property IdentityFamily As String Implements IIdentityKeyFamilyDriven.IdentityFamily
+		Public ReadOnly Property IdentityFamily As String Implements IIdentityKeyDriven.IdentityFamily
 			Get
 				Return Me.GetType().Name
 			End Get

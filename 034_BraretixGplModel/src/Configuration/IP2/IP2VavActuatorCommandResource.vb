@@ -154,7 +154,7 @@ Namespace Configuration.IP2
             End Get
         End Property
 
-        Public ReadOnly Property BindingManager As IP2ResourceBindingManager Implements IIP2Resource.BindingManager
+        Public ReadOnly Property BindingManager As IP2ResourceBindingManager
             Get
                 Return Me.m_BindingManager
             End Get

@@ -78,7 +78,7 @@ Namespace Configuration.IP2
 
 #Region "Interface Properties"
 
-        ReadOnly Property IdentityFamily As String Implements IIP2Resource.IdentityFamily
+        ReadOnly Property IdentityFamily As String Implements IIdentityKeyDriven.IdentityFamily
             Get
                 ' Uses the BacnetIPObjectResource type name, so this resource is in the same
                 ' identity family as every resource that reports that name.
@@ -115,7 +115,7 @@ Namespace Configuration.IP2
             End Get
         End Property
 
-        ReadOnly Property BindingManager As IP2ResourceBindingManager Implements IIP2Resource.BindingManager
+        ReadOnly Property BindingManager As IP2ResourceBindingManager
             Get
                 Return m_BindingManager
             End Get
@@ -286,7 +286,7 @@ Namespace Configuration.IP2
 
 #Region "Resource runtime objects"
 
-        Public Function GetHardwareId() As String Implements IIP2Resource.GetHardwareId
+        Public Function GetHardwareId() As String
             ' Wraps every 100 indexes: index 0 gives "1", index 98 gives "99", index 99 gives "0"
             ' and index 100 gives "1" again. The integer result is converted implicitly to the
             ' String return type.

@@ -9,5 +9,6 @@ Namespace Configuration.IP2.Synchronization
         ''' ReadWrite is its own value and not Read Or Write, since the enum has no Flags attribute.
         ''' </summary>
         ReadWrite
+        None
     End Enum
 End Namespace
