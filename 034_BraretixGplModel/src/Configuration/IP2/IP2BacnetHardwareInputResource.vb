@@ -290,7 +290,7 @@ Namespace Configuration.IP2
 #Region "IConfigurableResource Implementation"
 
     ''' <inheritdoc/>
-    Public Overloads Function ProvideWriteRequests() As List(Of IP2ConfigurationRequest) Implements IConfigurableResource(Of IP2ConfigurationRequest).ProvideWriteRequests
+    Public Overloads Function ProvideWriteRequests() As List(Of IP2ConfigurationRequest) Implements IIP2Resource.ProvideWriteRequests
       Dim requests = New List(Of IP2ConfigurationRequest)()
       '   add global device configuration request
       Dim configurationRequest As IP2ConfigurationRequest = Me.CreateDeviceConfigurationWriteRequest()
@@ -302,7 +302,7 @@ Namespace Configuration.IP2
     End Function
 
     ''' <inheritdoc/>
-    Public Overloads Function ProvideReadRequests() As List(Of IP2ConfigurationRequest) Implements IConfigurableResource(Of IP2ConfigurationRequest).ProvideReadRequests
+    Public Overloads Function ProvideReadRequests() As List(Of IP2ConfigurationRequest) Implements IIP2Resource.ProvideReadRequests
       Dim requests = New List(Of IP2ConfigurationRequest)()
       '   add global device configuration request
       Dim configurationRequest As IP2ConfigurationRequest = Me.CreateDeviceConfigurationReadRequest()
@@ -313,7 +313,7 @@ Namespace Configuration.IP2
     End Function
 
     ''' <inheritdoc/>
-    Public Overloads Function ProvideDeleteRequests() As List(Of IP2ConfigurationRequest) Implements IConfigurableResource(Of IP2ConfigurationRequest).ProvideDeleteRequests
+    Public Overloads Function ProvideDeleteRequests() As List(Of IP2ConfigurationRequest) Implements IIP2Resource.ProvideDeleteRequests
       Dim requests = New List(Of IP2ConfigurationRequest)()
       '   add global device configuration request
       Dim configurationRequest As IP2ConfigurationRequest = Me.CreateDeviceConfigurationDeleteRequest()

@@ -322,7 +322,7 @@ Public Class IP2ControlNumericVariableResource
     ''' Each provider returns an empty list, never Nothing, when no request can be created. The read
     ''' and delete providers below follow the same rule.
     ''' </summary>
-    Public Function ProvideWriteRequests() As List(Of IP2ConfigurationRequest) Implements IIP2ResourceConfigurationRequestProvider.ProvideWriteRequests
+    Public Function ProvideWriteRequests() As List(Of IP2ConfigurationRequest) Implements IIP2Resource.ProvideWriteRequests
         Dim requests As New List(Of IP2ConfigurationRequest)
 
         Dim request = Me.CreateDeviceConfigurationWriteRequest()
@@ -333,7 +333,7 @@ Public Class IP2ControlNumericVariableResource
         Return requests
     End Function
 
-    Public Function ProvideReadRequests() As List(Of IP2ConfigurationRequest) Implements IIP2ResourceConfigurationRequestProvider.ProvideReadRequests
+    Public Function ProvideReadRequests() As List(Of IP2ConfigurationRequest) Implements IIP2Resource.ProvideReadRequests
         Dim requests As New List(Of IP2ConfigurationRequest)
 
         Dim request = Me.CreateDeviceConfigurationReadRequest()
@@ -344,7 +344,7 @@ Public Class IP2ControlNumericVariableResource
         Return requests
     End Function
 
-    Public Function ProvideDeleteRequests() As List(Of IP2ConfigurationRequest) Implements IIP2ResourceConfigurationRequestProvider.ProvideDeleteRequests
+    Public Function ProvideDeleteRequests() As List(Of IP2ConfigurationRequest) Implements IIP2Resource.ProvideDeleteRequests
         Dim requests As New List(Of IP2ConfigurationRequest)
 
         Dim request = Me.CreateDeviceConfigurationDeleteRequest()
