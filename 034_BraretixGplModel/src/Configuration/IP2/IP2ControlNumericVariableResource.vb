@@ -101,7 +101,7 @@ Public Class IP2ControlNumericVariableResource
         End Get
     End Property
 
-    Public ReadOnly Property ConfigurationDataHandler As IP2ResourceConfigurationDataHandler Implements IGfxConfigurable(Of IP2ResourceConfigurationDataHandler).ConfigurationDataHandler
+    Public ReadOnly Property ConfigurationDataHandler As IP2ResourceConfigurationDataHandler Implements IIP2Resource.ConfigurationDataHandler
         Get
             Return Me.m_ConfigurationDataHandler
         End Get
