@@ -24,7 +24,7 @@ Namespace Configuration.IP2
 		''' <summary>
 		''' Guid of element owning the binding
 		''' </summary>
-		<XmlElementName("OwnerGuid")> _
+		<[Shared].Serialization.XmlElementName("OwnerGuid")> _
 		Private m_OwnerGuid As String
 
 #End Region

@@ -11,7 +11,7 @@ Namespace Configuration.IP2
   ''' </summary>
   <ObjectJsonWriter(GetType(IP2DaliControlGearDiscoveryRequestParametersJsonWriter))>
   Public Class IP2DaliControlGearDiscoveryRequestParameters
-    Inherits Component
+    Inherits [Shared].Properties.Component
 
 #Region "Properties"
 
@@ -29,7 +29,7 @@ Namespace Configuration.IP2
 
 #Region "Properties"
 
-    <ValueRepresentation(Properties.ValueRepresentation.Default)>
+    <ValueRepresentation(ValueRepresentation.Default)>
     <DisplayName("Module")>
     <Browsable(False)>
     Public ReadOnly Property ModuleId As GenericProperty(Of Integer)
@@ -38,7 +38,7 @@ Namespace Configuration.IP2
       End Get
     End Property
 
-    <ValueRepresentation(Properties.ValueRepresentation.Default)>
+    <ValueRepresentation(ValueRepresentation.Default)>
     <DisplayName("Discover Type")>
     <DefaultValue(1)>
     <CustomEnumProvider("OnGetDiscoverType", False, True)>
