@@ -14,8 +14,7 @@ Namespace Identity
     ''' An object whose key must stay unique among its siblings.
     ''' </summary>
     Public Interface IIdentityKeyDriven
-
-        ReadOnly Property IdentityFamily As String
+        Inherits IIdentityKeyProvider
 
         Sub ValidateKey()
         Function GetKeySiblings() As List(Of IIdentityKeyDriven)
@@ -40,8 +39,21 @@ Namespace Identity
     End Interface
 
     Public Interface INumberBasedIdentification
+        Inherits IIndexBasedIdentification
 
         ReadOnly Property Number As Integer
+
+    End Interface
+
+    Public Interface ISimpleIdentification
+
+        Property Name As String
+
+    End Interface
+
+    Public Interface IIndexBasedIdentification
+
+        ReadOnly Property Index As Integer
 
     End Interface
 End Namespace

@@ -87,7 +87,7 @@ Public Class IP2ControlNumericVariableResource
     <Category("General")>
     <DisplayName("Units")>
     <ValueRepresentation(ValueRepresentation.Enumeration)>
-    <DefaultValue(EngineeringUnits.Unitless)>
+    <DefaultValue(EngineeringUnits.NoUnits)>
     Public ReadOnly Property ObjectUnit As GenericProperty(Of EngineeringUnits)
         Get
             Return CType(Properties("ObjectUnit"), GenericProperty(Of EngineeringUnits))
@@ -101,7 +101,7 @@ Public Class IP2ControlNumericVariableResource
         End Get
     End Property
 
-    Public ReadOnly Property ConfigurationDataHandler As IP2ResourceConfigurationDataHandler Implements IGfxConfigurable(Of IP2ResourceConfigurationDataHandler).ConfigurationDataHandler
+    Public ReadOnly Property ConfigurationDataHandler As IP2ResourceConfigurationDataHandler Implements IIP2Resource.ConfigurationDataHandler
         Get
             Return Me.m_ConfigurationDataHandler
         End Get
@@ -249,7 +249,7 @@ Public Class IP2ControlNumericVariableResource
     Private Sub UpdateResourceFormatFromObjectUnit()
         ' Unitless maps to no format at all, which makes formatted values fall back to the plain
         ' Single output.
-        If Me.ObjectUnit.Value = EngineeringUnits.Unitless Then
+        If Me.ObjectUnit.Value = EngineeringUnits.NoUnits Then
             Me.ResourceFormat = Nothing
             Return
         End If
@@ -322,7 +322,7 @@ Public Class IP2ControlNumericVariableResource
     ''' Each provider returns an empty list, never Nothing, when no request can be created. The read
     ''' and delete providers below follow the same rule.
     ''' </summary>
-    Public Function ProvideWriteRequests() As List(Of IP2ConfigurationRequest) Implements IIP2ResourceConfigurationRequestProvider.ProvideWriteRequests
+    Public Function ProvideWriteRequests() As List(Of IP2ConfigurationRequest) Implements IIP2Resource.ProvideWriteRequests
         Dim requests As New List(Of IP2ConfigurationRequest)
 
         Dim request = Me.CreateDeviceConfigurationWriteRequest()
@@ -333,7 +333,7 @@ Public Class IP2ControlNumericVariableResource
         Return requests
     End Function
 
-    Public Function ProvideReadRequests() As List(Of IP2ConfigurationRequest) Implements IIP2ResourceConfigurationRequestProvider.ProvideReadRequests
+    Public Function ProvideReadRequests() As List(Of IP2ConfigurationRequest) Implements IIP2Resource.ProvideReadRequests
         Dim requests As New List(Of IP2ConfigurationRequest)
 
         Dim request = Me.CreateDeviceConfigurationReadRequest()
@@ -344,7 +344,7 @@ Public Class IP2ControlNumericVariableResource
         Return requests
     End Function
 
-    Public Function ProvideDeleteRequests() As List(Of IP2ConfigurationRequest) Implements IIP2ResourceConfigurationRequestProvider.ProvideDeleteRequests
+    Public Function ProvideDeleteRequests() As List(Of IP2ConfigurationRequest) Implements IIP2Resource.ProvideDeleteRequests
         Dim requests As New List(Of IP2ConfigurationRequest)
 
         Dim request = Me.CreateDeviceConfigurationDeleteRequest()
@@ -358,7 +358,7 @@ Public Class IP2ControlNumericVariableResource
 
 #Region "IPresentValueHolder Members"
 
-    Public Overloads Function GetPresentValue() As Single Implements IIP2Resource.GetPresentValue
+    Public Overloads Function GetPresentValue() As Single
         Dim request = DeviceRestComponent.GetComponentRequestFromName(DirectCast(Me.Project.DevicePlatform, IP2Platform),
                                                                       "ControlNumericVariable",
                                                                       "GetValue")
@@ -379,7 +379,7 @@ Public Class IP2ControlNumericVariableResource
         Return value
     End Function
 
-    Public Overloads Sub SetPresentValue(value As Single) Implements IIP2Resource.SetPresentValue
+    Public Overloads Sub SetPresentValue(value As Single)
         Dim request = DeviceRestComponent.GetComponentRequestFromName(DirectCast(Me.Project.DevicePlatform, IP2Platform),
                                                                       "ControlNumericVariable",
                                                                       "SetValue")
