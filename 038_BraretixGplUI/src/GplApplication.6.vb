@@ -149,7 +149,7 @@ Partial Public Class GplApplication
             Dim selectedObject = drawingController.SelectedObjects(0)
             actions = ObjectActionManager.GetActionsForObject(selectedObject)
 
-            For Each action In actions
+            For Each action As ObjectActionInfo In actions
                 objectInstanceLabels.Add(action.Text)
             Next
 
@@ -240,7 +240,7 @@ Partial Public Class GplApplication
         ' Common actions are added in every case.
         If Not DebugActive AndAlso Not Me.m_ProjectManager.ActiveDocument.Locked Then
             Select Case ProjectManager.Project.TagManager.GetObjectsAction(selectedObjects)
-                Case TagAction.ReplaceByLinks
+                Case TagAction.RemoveHubAndTargets
                     selectedObjectsActions.Add(New Shapes.ShapesActionInfo("Transform to direct links", Nothing, AddressOf OnTransformObjectstoLinks))
             End Select
         End If
@@ -281,7 +281,7 @@ Partial Public Class GplApplication
         ' During debugging, the monitored set is rebuilt from the visible drawings on a
         ' thread-pool task.
         If DebugActive Then
-            Task.Run(Sub()
+            System.Threading.Tasks.Task.Run(Sub()
                          DevicePlatform.Debugger.ClearMonitoredDocuments()
                          For Each drawingDocument As IDrawingDocument In GetVisibleDocuments(Of IDrawingDocument)()
                              DevicePlatform.Debugger.AddDocumentToMonitor(drawingDocument)
@@ -309,7 +309,7 @@ Partial Public Class GplApplication
         ' Once the last tab closes, the active document is cleared so commands don't target a
         ' closed document.
         If m_MainForm.MdiChildren.Length = 0 Then
-            CType(Me.m_ProjectManager, ProjectManager).ActivateDocument(Nothing)
+            CType(Me.m_ProjectManager, ProjectManager).ActivateDocument(CType(Nothing, DocumentController))
         End If
     End Sub
 
@@ -375,7 +375,7 @@ Partial Public Class GplApplication
 
         ' Clear platform monitored items
 
-        Task.Run(Sub()
+        System.Threading.Tasks.Task.Run(Sub()
                      ' Monitor values are cleared in the model off the UI thread. While debugging,
                      ' the visible drawings are then re-requested so their monitors refill.
                      For Each documentController In m_ProjectManager.Documents
@@ -489,7 +489,7 @@ Partial Public Class GplApplication
         Me.SetAllTabProperties()
 
         ' Initial values are requested for every visible drawing, not only the active one.
-        Task.Run(Sub()
+        System.Threading.Tasks.Task.Run(Sub()
                      For Each drawingDocument As IDrawingDocument In GetVisibleDocuments(Of IDrawingDocument)()
                          DevicePlatform.Debugger.UpdateDocument(drawingDocument)
                      Next
@@ -661,15 +661,15 @@ Partial Public Class GplApplication
         Catch ex As DeviceRuntimeVersionMismatchException
             ' These exceptions are shown to the user as compiler errors instead of being logged.
             Me.ErrorList.ClearErrors()
-            Me.ErrorList.AddError(ex.Message, ErrorSeverity.Compiler, True)
+            Me.ErrorList.AddError(ex.Message, ErrorSeverity.Critical, True)
             Return False
         Catch ex As CompiledCodeTooLargeException
             Me.ErrorList.ClearErrors()
-            Me.ErrorList.AddError(ex.Message, ErrorSeverity.Compiler, True)
+            Me.ErrorList.AddError(ex.Message, ErrorSeverity.Critical, True)
             Return False
         Catch ex As LicenseException
             Me.ErrorList.ClearErrors()
-            Me.ErrorList.AddError(ex.Message, ErrorSeverity.Compiler, True)
+            Me.ErrorList.AddError(ex.Message, ErrorSeverity.Critical, True)
             Return False
         Catch ex As Exception
             ErrorManager.LogError(ex)

@@ -388,7 +388,7 @@ Partial Public Class GplApplication
 
 		' The project is read from the platform that was just installed, so this must stay
 		' after the platform swap.
-		If openProject Then OpenProject()
+		If openProject Then Me.OpenProject()
 		VerifyIfDeviceShouldBeSetup()
 		If m_UIPlatform IsNot Nothing Then
 			' The Finally raises DevicePlatformInitialized even if Initialize throws. The
@@ -515,8 +515,8 @@ Partial Public Class GplApplication
 
 		'Create a document
 		Dim doc As DrawingDocument = New Model.DrawingDocument("New Programming Sheet")
-		doc.PageSetup.PageSize = GeneralSettings.DrawingSheetPageSize
-		doc.PageSetup.PageSizeOption = GeneralSettings.DrawingSheetPageSizeOption
+		doc.PageSetup.PageSize = Model.GeneralSettings.DrawingSheetPageSize
+		doc.PageSetup.PageSizeOption = Model.GeneralSettings.DrawingSheetPageSizeOption
 		m_ProjectManager.Project.Documents.Add(doc)
 		m_ProjectManager.Project.NotifyProjectChanged()
 

@@ -31,7 +31,7 @@ Partial Public Class GplApplication
 #Region " Projects "
 
     Public Function OpenProject(ByVal value As Project, ByVal askToSave As Boolean) As Boolean
-        Debug.Assert(Not value Is Nothing)
+        System.Diagnostics.Debug.Assert(Not value Is Nothing)
 
         Windows.Forms.Cursor.Current = Windows.Forms.Cursors.WaitCursor
 

@@ -229,7 +229,7 @@ Partial Public Class GplApplication
     Private Sub OnProjectResolving(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs)
         ' The user is asked only in Advanced resolution mode and only if nothing has cancelled
         ' yet. Any answer but Yes cancels resolving.
-        If Not e.Cancel AndAlso ProjectResolutionContextInjectionMonitor.GetCurrentContextResolutionMode() = ProjectResolutionMode.Advanced Then
+        If Not e.Cancel AndAlso ProjectResolutionContextInjectionMonitor.GetCurrentContextResolutionMode() = ProjectResolutionMode.ExplictResolution Then
             Dim result As DialogResult = MessageBox.Show((String.Format(My.Resources.UI_Strings.Project_Resolution_IsResolving, Environment.NewLine)), ApplicationInformation.ApplicationName, MessageBoxButtons.YesNo, MessageBoxIcon.Question)
             e.Cancel = Not result = DialogResult.Yes
         End If
@@ -245,7 +245,7 @@ Partial Public Class GplApplication
         ' Clears the active document only when every child actually closed, since a child may
         ' cancel its own close.
         If m_MainForm.MdiChildren.Length = 0 AndAlso Not m_ProjectManager Is Nothing AndAlso Not m_ProjectManager.ActiveDocument Is Nothing Then
-            m_ProjectManager.ActivateDocument(Nothing)
+            m_ProjectManager.ActivateDocument(CType(Nothing, DocumentController))
         End If
     End Sub
 
@@ -347,7 +347,7 @@ Partial Public Class GplApplication
             If RegionInfo.CurrentRegion.IsMetric Then
                 My.Settings.MeasurementSystem = MeasurementSystem.Metric
             Else
-                My.Settings.MeasurementSystem = MeasurementSystem.Imperial
+                My.Settings.MeasurementSystem = MeasurementSystem.US
             End If
         End If
     End Sub

@@ -506,7 +506,7 @@ Partial Public Class GplApplication
         Get
             ' Without a UI platform the mode reads as Disabled, whatever value was last
             ' assigned.
-            Return If(UIPlatform Is Nothing, Model.CodeLibrary.AutoIncrementMode.Disabled, UIPlatform.AutoIncrementMode)
+            Return If(UIPlatform Is Nothing, Model.CodeLibrary.AutoIncrementMode.None, UIPlatform.AutoIncrementMode)
         End Get
         Set(value As Braretix.Gpl.Model.CodeLibrary.AutoIncrementMode)
             ' Without a UI platform the assigned value is discarded rather than kept, so a

@@ -236,6 +236,7 @@ Namespace Runtime
             AutoFocus = 0
             UserFocus = 1
             ManualFocus = 2
+            Transient = 3
         End Enum
 
     End Class

@@ -391,7 +391,7 @@ Namespace Documents
             RaiseEvent ZoomChanged(Me, e)
         End Sub
 
-        Public Sub DeleteSelectedObjects()
+        Public Sub DeleteSelectedObjects() Implements ISelectableObjects.DeleteSelectedObjects
             BeginBatchUpdate()
             Dim cmds As New CompositeCommand
 
@@ -431,7 +431,7 @@ Namespace Documents
             Return Document.Shapes.Contains(shape)
         End Function
 
-        Public Sub SelectAll()
+        Public Sub SelectAll() Implements ISelectableObjects.SelectAll
             m_View.SelectAll()
         End Sub
 

@@ -131,14 +131,14 @@ Namespace Documents
 			m_View.Redo()
 		End Sub
 
-		Public Sub DeleteSelectedObjects()
+		Public Sub DeleteSelectedObjects() Implements ISelectableObjects.DeleteSelectedObjects
 			If (m_View Is Nothing) Then
 				Return
 			End If
 			m_View.DeleteSelection()
 		End Sub
 
-		Public Sub SelectAll() 
+		Public Sub SelectAll() Implements ISelectableObjects.SelectAll
 			If (m_View Is Nothing) Then
 				Return
 			End If

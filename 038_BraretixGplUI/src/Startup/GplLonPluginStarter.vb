@@ -58,12 +58,12 @@ Namespace Startup
             pluginInfo.Version = System.Reflection.Assembly.GetEntryAssembly().GetName().Version.ToString(3)
 
             ' Gets the information about the "device" commands exposed in the plugin.
-            pluginInfo.AddCommand(Info.Odm.OdmInfo.DeviceCommandName, LnsClassId.NodeObject, CommandId.Configuration, True,
+            pluginInfo.AddCommand(Info.Odm.OdmInfo.DeviceCommandName, LnsClassId.AppDevice, CommandId.Configure, True,
                     DeviceScope.Device)
 
             ' Add "LMO" command.
             Dim lmoCommand As New LonMarkObjectCommandInfo(pluginInfo, Info.Odm.OdmInfo.LmoCommandName, String.Empty,
-                                                            LnsClassId.FreeProgLonMarkObject, CommandId.Configuration,
+                                                            LnsClassId.LonMarkObject, CommandId.Configure,
                                                             True)
             ' The LMO command is offered only on LonMark objects whose type index equals the
             ' configured value. With a value of, say, 20000, the condition reads

@@ -211,13 +211,13 @@ Public Class RecentUnitManager
 
     End Sub
 
-    Public Function CreateUnitFromConfigurationElement(ByVal element As UnitConfigurationElement) As EngineeringUnitsFormat
+    Public Function CreateUnitFromConfigurationElement(ByVal element As UnitConfigurationElement) As Braretix.Gpl.Model.Shapes.Blocks.EngineeringUnitsFormat
         ' UnitData must be the integer text of an EngineeringUnits value, or CInt throws. UnitType
         ' is not read here.
-        Return New EngineeringUnitsFormat(CType(CInt(element.UnitData), Network.Data.Units.EngineeringUnits))
+        Return New Braretix.Gpl.Model.Shapes.Blocks.EngineeringUnitsFormat(CType(CInt(element.UnitData), Network.Data.Units.EngineeringUnits))
     End Function
 
-    Private Function CreateConfigurationElementFromUnit(ByVal unit As EngineeringUnitsFormat) As UnitConfigurationElement
+    Private Function CreateConfigurationElementFromUnit(ByVal unit As Braretix.Gpl.Model.Shapes.Blocks.EngineeringUnitsFormat) As UnitConfigurationElement
         Dim element As New UnitConfigurationElement()
         element.UnitText = unit.ToString(Nothing)
         ' Stored as "full type name, assembly name", without version.
@@ -264,16 +264,16 @@ Public Class RecentUnitManager
         'We insert it if and only if it has not been inserted before ( we'll remove every other equal strings from the list )
 
 
-        Dim engineeringUnits As EngineeringUnitsFormat = Nothing
+        Dim engineeringUnits As Braretix.Gpl.Model.Shapes.Blocks.EngineeringUnitsFormat = Nothing
 
         If (Me.IsEngineeringUnitsGenericProperty(value)) Then
-            engineeringUnits = New EngineeringUnitsFormat(CType(CType(value, ObjectProperty).Value, Network.Data.Units.EngineeringUnits))
-        ElseIf (TypeOf value Is EngineeringUnitsFormat) Then
-            engineeringUnits = CType(value, EngineeringUnitsFormat)
+            engineeringUnits = New Braretix.Gpl.Model.Shapes.Blocks.EngineeringUnitsFormat(CType(CType(value, ObjectProperty).Value, Network.Data.Units.EngineeringUnits))
+        ElseIf (TypeOf value Is Braretix.Gpl.Model.Shapes.Blocks.EngineeringUnitsFormat) Then
+            engineeringUnits = CType(value, Braretix.Gpl.Model.Shapes.Blocks.EngineeringUnitsFormat)
         ElseIf (TypeOf value Is Network.Data.Units.EngineeringUnits) Then
-            engineeringUnits = New EngineeringUnitsFormat(CType(value, Network.Data.Units.EngineeringUnits))
+            engineeringUnits = New Braretix.Gpl.Model.Shapes.Blocks.EngineeringUnitsFormat(CType(value, Network.Data.Units.EngineeringUnits))
         ElseIf (TypeOf value Is Network.Data.Units.Unit) Then
-            engineeringUnits = New EngineeringUnitsFormat(CType(value, Network.Data.Units.Unit).Id)
+            engineeringUnits = New Braretix.Gpl.Model.Shapes.Blocks.EngineeringUnitsFormat(CType(value, Network.Data.Units.Unit).Id)
         End If
 
         If (engineeringUnits IsNot Nothing) Then
@@ -341,7 +341,7 @@ Public Class RecentUnitManager
         FillUnitListTool(listTool, UnitCfg.FavoriteUnits)
     End Sub
 
-    Public Function IsPartOfFavoriteUnits(ByVal format As EngineeringUnitsFormat) As Boolean
+    Public Function IsPartOfFavoriteUnits(ByVal format As Braretix.Gpl.Model.Shapes.Blocks.EngineeringUnitsFormat) As Boolean
         For i As Integer = 0 To UnitCfg.FavoriteUnits.Count - 1
             ' Matching is by display text only, not by unit data.
             If (UnitCfg.FavoriteUnits(i).UnitText.Equals(format.ToString(Nothing))) Then
@@ -371,7 +371,7 @@ Public Class RecentUnitManager
     End Sub
 
 
-    Public Sub RemoveFromFavoriteUnits(ByVal format As EngineeringUnitsFormat)
+    Public Sub RemoveFromFavoriteUnits(ByVal format As Braretix.Gpl.Model.Shapes.Blocks.EngineeringUnitsFormat)
         'Favorite Item which is to be removed 
         Dim toREmove As New List(Of UnitConfigurationElement)
         For i As Integer = 0 To UnitCfg.FavoriteUnits.Count - 1

@@ -279,6 +279,8 @@ Namespace Platforms.Common.DeviceTemplates
   Public Enum DeviceTemplateType
     Device = 0
     Extension
+    None = 2
+    Bacnet = 3
   End Enum
 
   Public Enum DeviceFileComponentFormatParameter

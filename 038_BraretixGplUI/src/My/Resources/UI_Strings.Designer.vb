@@ -37,6 +37,12 @@ Namespace My.Resources
             End Set
         End Property
 
+        Friend ReadOnly Property GplApplication_ConnectToDevice_DeviceNotRecognized() As String
+            Get
+                Return ResourceManager.GetString("GplApplication_ConnectToDevice_DeviceNotRecognized", resourceCulture)
+            End Get
+        End Property
+
         Friend ReadOnly Property CodeLibraryManager_AddCodeSnippetFromFile_NodeAlreadyExists() As String
             Get
                 Return ResourceManager.GetString("CodeLibraryManager_AddCodeSnippetFromFile_NodeAlreadyExists", resourceCulture)

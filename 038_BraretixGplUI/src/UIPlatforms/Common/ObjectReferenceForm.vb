@@ -407,7 +407,7 @@ Public Class ObjectReferenceForm
     ''' Each description may hold several comma-separated parts. Empty parts and repeats are
     ''' dropped, and first-seen order is kept. With no parts at all, the result is an empty string.
     ''' </summary>
-    Private Function GetReferenceInfoDescriptionString(ByVal selecteditems As IList(Of Object), ByVal typeOfReference As ReferenceType, ByVal action As Func(Of ReferenceableInfo, Configuration.ResourceType, String)) As String
+    Private Function GetReferenceInfoDescriptionString(ByVal selecteditems As IList(Of Object), ByVal typeOfReference As ReferenceType, ByVal action As Func(Of ReferenceableInfo, Model.Configuration.ResourceType, String)) As String
         Dim referencedBy As String = String.Empty
         Dim lines As New List(Of String)
         For Each element As Object In selecteditems
@@ -435,7 +435,7 @@ Public Class ObjectReferenceForm
     ''' <param name="referenceable"></param>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Private Function GetReferenceableDescription(ByVal referenceable As ReferenceableInfo, ByVal resourceType As Configuration.ResourceType) As String
+    Private Function GetReferenceableDescription(ByVal referenceable As ReferenceableInfo, ByVal resourceType As Model.Configuration.ResourceType) As String
         Return referenceable.GetReferenceableDescription(resourceType)
     End Function
 
@@ -446,7 +446,7 @@ Public Class ObjectReferenceForm
     ''' <param name="resourceType"></param>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Private Function GetReferenceTypeDescription(ByVal referenceable As ReferenceableInfo, ByVal resourceType As Configuration.ResourceType) As String
+    Private Function GetReferenceTypeDescription(ByVal referenceable As ReferenceableInfo, ByVal resourceType As Model.Configuration.ResourceType) As String
         Return referenceable.GetReferenceTypeDescription(resourceType)
     End Function
 

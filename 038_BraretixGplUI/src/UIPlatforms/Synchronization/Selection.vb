@@ -88,7 +88,7 @@ Public Class Selection
     ''' <summary>
     ''' Prepares the page to be shown
     ''' </summary>
-    Public Sub ShowPage()
+    Public Sub ShowPage() Implements IWizardPage.ShowPage
         'Set the SynchronizationDirection to download
         'this is needed in case the select device dialog was needed
         With Wizard.GetData(Of WizardData)

@@ -69,6 +69,7 @@ Namespace Lon.Lns.Plugin
         ''' </summary>
         [ObjectServer] = 1
         [System] = 2
+        [Device] = 3
     End Enum
 
     ''' <summary>

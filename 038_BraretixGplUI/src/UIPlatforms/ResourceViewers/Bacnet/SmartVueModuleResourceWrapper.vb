@@ -42,7 +42,7 @@ Namespace UIPlatforms.ResourceViewers.Bacnet
         ''' is a SmartVue module block; otherwise the input's usual unit, the temperature following
         ''' the project measurement system.
         ''' </summary>
-        Public Function GetObjectFormat() As Shapes.PortFormat
+        Public Function GetObjectFormat() As Shapes.Blocks.PortFormat
             If MyBase.Resource.ResourceUsers.Count > 0 AndAlso TypeOf MyBase.Resource.ResourceUsers(0).User Is Shapes.Blocks.Bacnet.BacnetSmartVueModule Then
                 Return DirectCast(MyBase.Resource.ResourceUsers(0).User, Shapes.Blocks.Bacnet.BacnetSmartVueModule).OutputPorts(Me.ModuleObjectType.ToString()).Format
             End If

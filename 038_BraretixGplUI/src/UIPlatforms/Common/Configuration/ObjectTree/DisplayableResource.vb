@@ -18,7 +18,7 @@ Namespace UIPlatforms.Common.Configuration.ObjectTree
 
     Private m_SupportsDelete As Boolean
 
-    Public Property SupportsRemove() As Boolean
+    Public Property SupportsRemove() As Boolean Implements IRemovableObject.SupportsRemove
       Get
         Return Me.m_SupportsDelete
 
