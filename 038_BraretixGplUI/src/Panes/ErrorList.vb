@@ -259,11 +259,11 @@ Namespace Panes
                 ' A severity not listed here leaves the icon at its default and the title empty.
                 Select Case err.Severity
 
-                    Case Model.Compilation.ErrorSeverity.CriticalError
+                    Case Model.Compilation.ErrorSeverity.Critical
                         icon = ToolTipImage.Error
                         title = "Compilation Error"
 
-                    Case Model.Compilation.ErrorSeverity.Info
+                    Case Model.Compilation.ErrorSeverity.Message
                         icon = ToolTipImage.Info
                         title = "Compilation Message"
 

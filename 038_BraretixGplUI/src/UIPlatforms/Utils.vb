@@ -37,7 +37,7 @@ Public Class EditorGenerator
 
             Case Else
                 ' Unrecognised formats get a plain numeric editor that shows no units.
-                Return New NumericPropertyEditor With {.MinimumValue = minValue, .MaximumValue = maxValue, .RangeVisible = Not IsRangeInfinite(minValue, maxValue), .UnitsDisplayMode = UnitsDisplayMode.None}
+                Return New NumericPropertyEditor With {.MinimumValue = minValue, .MaximumValue = maxValue, .RangeVisible = Not IsRangeInfinite(minValue, maxValue), .UnitsDisplayMode = UnitsDisplayMode.Hidden}
 
         End Select
     End Function

@@ -228,7 +228,7 @@ Public Class LcdScreenConfiguration
 
                 LcdScreenConfigurationHelper.UpdateScreenPreview(flpAboutPageTextLines, SplitContainer1.Panel2, SplitContainer1.Panel2.Height)
 
-            Case LcdScreenAboutPageDisplayStyle.Both
+            Case LcdScreenAboutPageDisplayStyle.ImageAndText
                 pnlTextAboutPage.Visible = True
                 pnlImageAboutPage.Visible = True
                 SplitContainer1.Panel1Collapsed = False
@@ -434,7 +434,7 @@ Public Class LcdScreenConfiguration
         pbAboutPage.Image = OdmInfo.LcdAboutScreenPreview
 
         ' Initialize about page options.
-        cbDisplayStyle.Items.Add(EnumTools.GetEnumMemberDescription(GetType(LcdScreenAboutPageDisplayStyle), LcdScreenAboutPageDisplayStyle.Both))
+        cbDisplayStyle.Items.Add(EnumTools.GetEnumMemberDescription(GetType(LcdScreenAboutPageDisplayStyle), LcdScreenAboutPageDisplayStyle.ImageAndText))
         cbDisplayStyle.Items.Add(EnumTools.GetEnumMemberDescription(GetType(LcdScreenAboutPageDisplayStyle), LcdScreenAboutPageDisplayStyle.ImageOnly))
         cbDisplayStyle.Items.Add(EnumTools.GetEnumMemberDescription(GetType(LcdScreenAboutPageDisplayStyle), LcdScreenAboutPageDisplayStyle.TextOnly))
         ' The stored enum value is used directly as the item index, which relies on the same

@@ -257,7 +257,7 @@ Namespace UIPlatforms.Common
             ' For unit id 95 no units are shown at all. Every other unit is shown but cannot be
             ' changed by the user.
             If prop.UnitId = 95 Then
-                editor.UnitsDisplayMode = UnitsDisplayMode.None
+                editor.UnitsDisplayMode = UnitsDisplayMode.Hidden
             Else
                 editor.UnitsChangeable = False
             End If

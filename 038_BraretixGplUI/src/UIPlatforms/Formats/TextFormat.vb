@@ -69,7 +69,7 @@ Public Class TextFormat
                 items.Add("L/s")
                 items.Add("m³/h")
                 items.Add("ppm")
-            Case MeasurementSystem.American
+            Case MeasurementSystem.US
                 items.Add("°F")
                 items.Add("%")
                 items.Add("in. w.c.")
