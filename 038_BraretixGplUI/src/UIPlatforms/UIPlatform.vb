@@ -1302,7 +1302,7 @@ Namespace UIPlatforms
                 If toolInfo.Tool.Key Is e.Tool.Key Then
                     ' The port is read from the LinkTo tool's SharedProps.Tag, so whoever opens
                     ' the menu must store the selected port there first.
-                    toolInfo.Callback(sender, New LinkToMenuToolClickedEventArgs(toolInfo, DirectCast(Application.ToolBars.Tools("LinkTo").SharedProps.Tag, IPort)))
+                    toolInfo.Callback.Invoke(sender, New LinkToMenuToolClickedEventArgs(toolInfo, DirectCast(Application.ToolBars.Tools("LinkTo").SharedProps.Tag, IPort)))
                     Exit For
                 End If
             Next

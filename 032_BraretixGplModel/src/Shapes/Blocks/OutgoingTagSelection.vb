@@ -8,7 +8,7 @@ Namespace Shapes.Blocks
     Public Class OutgoingTagSelection
         Inherits Form
 
-        Friend WithEvents cbOutgoingTags As ComboBox
+        Public WithEvents cbOutgoingTags As ComboBox
         Friend WithEvents btnOk As Button
         Friend WithEvents btnCancel As Button
         Private lblOutgoingTags As Label

@@ -43,6 +43,18 @@ Namespace My.Resources
             End Get
         End Property
 
+        Friend ReadOnly Property DrawingDocumentInfo_PageSize_DescriptionAttribute() As String
+            Get
+                Return ResourceManager.GetString("DrawingDocumentInfo_PageSize_DescriptionAttribute", resourceCulture)
+            End Get
+        End Property
+
+        Friend ReadOnly Property General_CategoryAttribute_Layout() As String
+            Get
+                Return ResourceManager.GetString("General_CategoryAttribute_Layout", resourceCulture)
+            End Get
+        End Property
+
         Friend ReadOnly Property CodeLibraryManager_AddCodeSnippetFromFile_NodeAlreadyExists() As String
             Get
                 Return ResourceManager.GetString("CodeLibraryManager_AddCodeSnippetFromFile_NodeAlreadyExists", resourceCulture)
