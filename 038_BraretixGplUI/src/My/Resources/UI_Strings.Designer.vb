@@ -37,6 +37,24 @@ Namespace My.Resources
             End Set
         End Property
 
+        Friend ReadOnly Property GplApplication_ConnectToDevice_DeviceNotRecognized() As String
+            Get
+                Return ResourceManager.GetString("GplApplication_ConnectToDevice_DeviceNotRecognized", resourceCulture)
+            End Get
+        End Property
+
+        Friend ReadOnly Property DrawingDocumentInfo_PageSize_DescriptionAttribute() As String
+            Get
+                Return ResourceManager.GetString("DrawingDocumentInfo_PageSize_DescriptionAttribute", resourceCulture)
+            End Get
+        End Property
+
+        Friend ReadOnly Property General_CategoryAttribute_Layout() As String
+            Get
+                Return ResourceManager.GetString("General_CategoryAttribute_Layout", resourceCulture)
+            End Get
+        End Property
+
         Friend ReadOnly Property CodeLibraryManager_AddCodeSnippetFromFile_NodeAlreadyExists() As String
             Get
                 Return ResourceManager.GetString("CodeLibraryManager_AddCodeSnippetFromFile_NodeAlreadyExists", resourceCulture)
