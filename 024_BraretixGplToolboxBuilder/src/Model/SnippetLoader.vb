@@ -1,0 +1,57 @@
+Imports System.IO
+Imports Braretix.Gpl.Model
+Imports Braretix.Gpl.Model.CodeLibrary
+Imports Braretix.Gpl.Model.Shapes
+Imports Braretix.Gpl.Model.Shapes.Blocks
+
+
+Namespace ClassLoader.Model
+
+    ''' <summary>
+    ''' Reads a code library snippet file and writes the block class that recreates it. Made by
+    ''' SnippetParser inside its own AppDomain, so every call crosses that domain's boundary.
+    ''' </summary>
+    Public Class SnippetLoader
+        Inherits MarshalByRefObject
+
+        Private m_Snippet As CodeSnippetPlaceHolder
+
+
+        Public Sub ParseSnippetFile(ByVal file As String)
+            m_Snippet = CodeSnippetPlaceHolder.FromFile(file)
+        End Sub
+
+
+        ''' <summary>
+        ''' Writes the class to classFilename and returns the file names of the assemblies its
+        ''' shapes come from (the references of the toolbox project).
+        ''' </summary>
+        Public Function GenerateClass(ByVal file As String, ByVal classFilename As String, ByVal className As String, ByVal classNamespace As String, ByVal programmaticName As String, ByVal autoHandleVariableNames As Boolean, ByVal imageString As String, ByVal color As Color, ByVal category As BlockCategory, ByVal exposeContent As Boolean, ByVal extraInformation As String) As List(Of String)
+            If m_Snippet Is Nothing Then ParseSnippetFile(file)
+
+            Dim document As New TemporaryDrawingDocument(Nothing)
+            Dim references As New List(Of String)
+            For Each shape As Shape In m_Snippet.Snippet.OfType(Of Shape)()
+                document.Shapes.Add(shape)
+                Dim reference As String = Path.GetFileName(shape.GetType().Assembly.Location)
+                If Not references.Contains(reference) Then references.Add(reference)
+            Next
+
+            Dim parameters As New ClassGeneratorParameters(document, className)
+            parameters.ClassNamespace = classNamespace
+            parameters.ProgrammaticName = programmaticName
+            parameters.AutoHandleVariableNames = autoHandleVariableNames
+            parameters.ImageString = imageString
+            parameters.Color = color
+            parameters.Category = category
+            parameters.ExposeContent = exposeContent
+            parameters.ExtraInformation = extraInformation
+
+            Dim generator As New DrawingClassGenerator(parameters)
+            generator.WriteToFile(classFilename)
+            Return references
+        End Function
+
+    End Class
+
+End Namespace
