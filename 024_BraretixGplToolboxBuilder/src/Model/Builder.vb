@@ -61,7 +61,7 @@ Namespace Model
             ' Only the file name of TargetFile is used here, while the project builds under
             ' TargetAssemblyName. The copy happens only when the built file carries that exact
             ' name.
-            Dim organizeFile As String = System.IO.Path.Combine(System.IO.Path.Combine(rootDirectory, "bin\Release\"), System.IO.Path.GetFileName(Component.TargetFile))
+            Dim organizeFile As String = System.IO.Path.Combine(System.IO.Path.Combine(rootDirectory, "bin", "Release"), System.IO.Path.GetFileName(Component.TargetFile))
             ' A failed build leaves no output file, so the existing TargetFile is kept unchanged.
             If System.IO.File.Exists(organizeFile) Then
                 System.IO.File.Copy(organizeFile, Component.TargetFile, True)
@@ -98,15 +98,15 @@ Namespace Model
             ' The placeholder comment in the template is swapped for the code collected from every
             ' generator, in container order.
             fileContent = fileContent.Replace("'<Resource Holder>", agregatedResourcesVbCode)
-            Using stream As New System.IO.StreamWriter(path & "\Resources\Resources.Designer.vb")
+            Using stream As New System.IO.StreamWriter(System.IO.Path.Combine(path, "Resources", "Resources.Designer.vb"))
                 stream.Write(fileContent)
                 stream.Flush()
             End Using
         End Sub
 
         Private Sub SaveResXFile(ByVal path As String, ByVal node As System.Xml.XmlNode)
-            System.IO.File.Create(path & "\Resources\Resources.resx").Close()
-            node.OwnerDocument.Save(path & "\Resources\Resources.resx")
+            System.IO.File.Create(System.IO.Path.Combine(path, "Resources", "Resources.resx")).Close()
+            node.OwnerDocument.Save(System.IO.Path.Combine(path, "Resources", "Resources.resx"))
         End Sub
 
         Private Sub UpdateProjectInfoForResources(ByVal itemGroup As System.Xml.XmlNode)
@@ -288,6 +288,8 @@ Namespace Model
             ' The project is rebuilt in Release, so its output lands in bin\Release, which is
             ' where the copy after the build looks for it.
             myProcess.StartInfo.Arguments = " """ & System.IO.Path.Combine(path, Me.Component.ProgramaticName & ".vbproj") & """ /t:Rebuild /p:Configuration=Release"
+            ' Under Mono no MSBuild.exe stands beside the runtime: the dotnet SDK's msbuild builds the project against the .NET Framework reference assemblies.
+            If Not System.IO.File.Exists(myProcess.StartInfo.FileName.Trim()) Then myProcess.StartInfo.FileName = "dotnet" : myProcess.StartInfo.Arguments = "msbuild" & myProcess.StartInfo.Arguments & " /p:TargetFrameworkRootPath=""" & Utilities.ReferenceAssembliesDirectory & """"
             myProcess.StartInfo.RedirectStandardOutput = True
             myProcess.StartInfo.UseShellExecute = False
             myProcess.StartInfo.WindowStyle = Diagnostics.ProcessWindowStyle.Hidden

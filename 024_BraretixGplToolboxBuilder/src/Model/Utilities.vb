@@ -15,6 +15,20 @@ Namespace Model
         End Property
 
         ''' <summary>
+        ''' The folder holding .NETFramework\v4.8 reference assemblies (the NuGet package the dotnet SDK restores),
+        ''' used where no MSBuild.exe stands beside the runtime.
+        ''' </summary>
+        Friend Shared ReadOnly Property ReferenceAssembliesDirectory As String
+            Get
+                Dim packages As String = Environment.GetEnvironmentVariable("NUGET_PACKAGES")
+                If String.IsNullOrEmpty(packages) Then packages = System.IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.UserProfile), ".nuget", "packages")
+                Dim package As String = System.IO.Path.Combine(packages, "microsoft.netframework.referenceassemblies.net48")
+                If Not System.IO.Directory.Exists(package) Then Return String.Empty
+                Return System.IO.Path.Combine(System.IO.Directory.GetDirectories(package).Max(), "build")
+            End Get
+        End Property
+
+        ''' <summary>
         ''' The Visual Basic reserved words, lower-cased: a generated class may not take one as its name.
         ''' </summary>
         Friend Shared ReadOnly KeyWords As String() = {
