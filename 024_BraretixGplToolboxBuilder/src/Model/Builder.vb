@@ -250,6 +250,8 @@ Namespace Model
             references.Add("RALNEZO.Shared.v1.dll")
             references.Add("RALNEZO.Network.Data.dll")
             references.Add("RALNEZO.Network.Data.Bacnet.dll")
+            ' The toolbox's image resources are read through it where they were built preserialized (the dotnet SDK's msbuild).
+            references.Add("System.Resources.Extensions.dll")
 
             For Each vblib As Container In Component.Containers
                 For Each item As Snippet In vblib.Snipets
@@ -289,7 +291,7 @@ Namespace Model
             ' where the copy after the build looks for it.
             myProcess.StartInfo.Arguments = " """ & System.IO.Path.Combine(path, Me.Component.ProgramaticName & ".vbproj") & """ /t:Rebuild /p:Configuration=Release"
             ' Under Mono no MSBuild.exe stands beside the runtime: the dotnet SDK's msbuild builds the project against the .NET Framework reference assemblies.
-            If Not System.IO.File.Exists(myProcess.StartInfo.FileName.Trim()) Then myProcess.StartInfo.FileName = "dotnet" : myProcess.StartInfo.Arguments = "msbuild" & myProcess.StartInfo.Arguments & " /p:TargetFrameworkRootPath=""" & Utilities.ReferenceAssembliesDirectory & """"
+            If Not System.IO.File.Exists(myProcess.StartInfo.FileName.Trim()) Then myProcess.StartInfo.FileName = "dotnet" : myProcess.StartInfo.Arguments = "msbuild" & myProcess.StartInfo.Arguments & " /p:GenerateResourceUsePreserializedResources=true /p:TargetFrameworkRootPath=""" & Utilities.ReferenceAssembliesDirectory & """"
             myProcess.StartInfo.RedirectStandardOutput = True
             myProcess.StartInfo.UseShellExecute = False
             myProcess.StartInfo.WindowStyle = Diagnostics.ProcessWindowStyle.Hidden

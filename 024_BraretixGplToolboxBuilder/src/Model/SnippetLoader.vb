@@ -29,7 +29,7 @@ Namespace ClassLoader.Model
         Public Function GenerateClass(ByVal file As String, ByVal classFilename As String, ByVal className As String, ByVal classNamespace As String, ByVal programmaticName As String, ByVal autoHandleVariableNames As Boolean, ByVal imageString As String, ByVal color As Color, ByVal category As BlockCategory, ByVal exposeContent As Boolean, ByVal extraInformation As String) As List(Of String)
             If m_Snippet Is Nothing Then ParseSnippetFile(file)
 
-            Dim document As New TemporaryDrawingDocument(Nothing)
+            Dim document As New SimpleCompositeBlock()
             Dim references As New List(Of String)
             For Each shape As Shape In m_Snippet.Snippet.OfType(Of Shape)()
                 document.Shapes.Add(shape)
