@@ -85,7 +85,7 @@ Namespace Configuration.Bacnet
         End Sub
         Private Function IsForceNonVisibility(ByVal resource As BacnetObjectResource) As Boolean
             ' Only resources marked Hidden through the deprecated visibility setting qualify.
-            Return resource.DeprecatedVisibility = DeprecatedVisibility.Hidden
+            Return resource.DeprecatedVisibility = DeprecatedVisibility.NonVisible
         End Function
         Private Function AreBacnetObjectValuesChanged(ByVal resource As BacnetObjectValueResource) As Boolean
             Try
@@ -117,7 +117,7 @@ Namespace Configuration.Bacnet
                         ' A timer counts as default only with a default-style name, StartToWait
                         ' direction and a time base in seconds.
                         If IsNameEquivalent(resource.Name, resource.GetDefaultNameToDisplay()) AndAlso
-                            resource.Direction.Value = Model.Configuration.Bacnet.TimerDirection.StartToWait AndAlso
+                            resource.Direction.Value = Model.Configuration.Bacnet.TimerDirection.CountUp AndAlso
                             resource.TimeBase.Value = Model.Configuration.Bacnet.TimerBaseTime.Seconds Then
 
                             m_RemovedResourceCount += 1
@@ -166,7 +166,7 @@ Namespace Configuration.Bacnet
             If (Me.Project.DevicePlatform.GetMaximumNumberOfResource(GetType(BacnetExternalPointResource)) = resources.Length) Then
                 For Each resource As BacnetExternalPointResource In resources
                     If Not HasResourceUsers(resource) Then
-                        If IsNameEquivalent(resource.Name, resource.GetDefaultNameToDisplay()) AndAlso resource.BindingType.Value = Model.Configuration.Bacnet.ExternalPointBindingType.LocallyBoundToBACnetObject Then
+                        If IsNameEquivalent(resource.Name, resource.GetDefaultNameToDisplay()) AndAlso resource.BindingType.Value = Model.Configuration.Bacnet.ExternalPointBindingType.Unassigned Then
                             m_RemovedResourceCount += 1
                             resource.Delete()
                         End If

@@ -143,8 +143,8 @@ Namespace Configuration.ShortStack
                     ' and default-named.
                     If (Not HasResourceUsers(resource) AndAlso
                                 IsNameEquivalent(resource.Name, resource.GetDefaultNameToDisplay()) AndAlso
-                                resource.Direction.Value = Braretix.Gpl.Model.Configuration.ShortStack.TimerDirection.Up AndAlso
-                                resource.TimeBase.Value = Braretix.Gpl.Model.Configuration.ShortStack.TimerBaseTime.BaseSeconds) Then
+                                resource.Direction.Value = Braretix.Gpl.Model.Configuration.ShortStack.TimerDirection.CountUp AndAlso
+                                resource.TimeBase.Value = Braretix.Gpl.Model.Configuration.ShortStack.TimerBaseTime.Seconds) Then
                         m_RemovedResourceCount += 1
                         resource.Delete()
                     End If
@@ -188,7 +188,7 @@ Namespace Configuration.ShortStack
                     If (resourceInput.CovPeriod.Value <> 0) Then
                         Return True
                     End If
-                    If (resourceInput.Mode.Value <> Braretix.Gpl.Model.Configuration.ShortStack.ShortStackNetworkVariableInputMode.None) Then
+                    If (resourceInput.Mode.Value <> Braretix.Gpl.Model.Configuration.ShortStack.ShortStackNetworkVariableInputMode.StandardNvi) Then
                         Return True
                     End If
                     If (resourceInput.DefaultOutput IsNot Nothing) Then
