@@ -817,7 +817,18 @@ Namespace Infragistics.Win
 
     Public MustInherit Class EmbeddableEditorBase
         Inherits Component
+        Private m_Disposed As Boolean
         Public Sub New()
+        End Sub
+        ''' <summary>True once the editor has been disposed.</summary>
+        Public Shadows ReadOnly Property Disposed As Boolean
+            Get
+                Return m_Disposed
+            End Get
+        End Property
+        Protected Overrides Sub Dispose(disposing As Boolean)
+            m_Disposed = True
+            MyBase.Dispose(disposing)
         End Sub
         Public Sub New(owner As EmbeddableEditorOwnerBase)
             Me.DefaultOwner = owner
@@ -950,7 +961,50 @@ Namespace Infragistics.Win
             SelectionStart = 0
             SelectionLength = CurrentEditText.Length
         End Sub
+        Private m_TextBox As TextBox
+        ''' <summary>The text box that edits the text; its text is the editor's edit text.</summary>
+        Public ReadOnly Property TextBox As TextBox
+            Get
+                If m_TextBox Is Nothing Then
+                    m_TextBox = New TextBox() With {.Text = CurrentEditText}
+                    AddHandler m_TextBox.TextChanged, Sub() CurrentEditText = m_TextBox.Text
+                End If
+                Return m_TextBox
+            End Get
+        End Property
+        Protected Overrides Sub Dispose(disposing As Boolean)
+            If disposing AndAlso m_TextBox IsNot Nothing Then m_TextBox.Dispose()
+            MyBase.Dispose(disposing)
+        End Sub
     End Class
+
+    ''' <summary>The element of a text editor.</summary>
+    Public Class EditorWithTextUIElement
+        Inherits UIElement
+        Public Sub New(parent As UIElement)
+            MyBase.New(parent)
+        End Sub
+    End Class
+
+    ''' <summary>The element of a combo editor (its text area and drop down button are children).</summary>
+    Public Class EditorWithComboUIElement
+        Inherits UIElement
+        Public Sub New(parent As UIElement)
+            MyBase.New(parent)
+        End Sub
+    End Class
+
+    Public Class EditorWithComboDropDownButtonUIElement
+        Inherits UIElement
+        Public Sub New(parent As UIElement)
+            MyBase.New(parent)
+        End Sub
+    End Class
+
+    ''' <summary>A control that selects items (for instance the days of a day view).</summary>
+    Public Interface ISelectionManager
+        Sub SelectItem(item As Infragistics.Shared.ISelectableItem, clearExistingSelection As Boolean)
+    End Interface
 
     Public Class EditorWithCombo
         Inherits EditorWithText

@@ -158,6 +158,13 @@ Namespace Infragistics.Win.UltraWinSchedule
             Add(a)
             Return a
         End Function
+        Public Overloads Function Add(appointment As Appointment) As Appointment
+            MyBase.Add(appointment)
+            Return appointment
+        End Function
+        Public Shadows Function GetEnumerator() As AppointmentEnumerator
+            Return New AppointmentEnumerator(Me)
+        End Function
         Protected Overrides Sub InsertItem(index As Integer, item As Appointment)
             item.m_Info = m_Info
             MyBase.InsertItem(index, item)
@@ -183,6 +190,74 @@ Namespace Infragistics.Win.UltraWinSchedule
         Friend Sub New(items As IEnumerable(Of Appointment))
             MyBase.New(items.ToList())
         End Sub
+        Public Shadows Function GetEnumerator() As AppointmentSubsetEnumerator
+            Return New AppointmentSubsetEnumerator(Me)
+        End Function
+        ''' <summary>Empties the subset (the appointments stay in the calendar info).</summary>
+        Public Sub Clear()
+            Items.Clear()
+        End Sub
+    End Class
+
+    ''' <summary>Walks a list of appointments (over a copy, so the list may change meanwhile).</summary>
+    Public Class AppointmentEnumerator
+        Implements IEnumerator
+        Private ReadOnly m_Items As List(Of Appointment)
+        Private m_Index As Integer = -1
+        Friend Sub New(items As IEnumerable(Of Appointment))
+            m_Items = items.ToList()
+        End Sub
+        Public ReadOnly Property Current As Appointment
+            Get
+                Return m_Items(m_Index)
+            End Get
+        End Property
+        Private ReadOnly Property CurrentObject As Object Implements IEnumerator.Current
+            Get
+                Return Current
+            End Get
+        End Property
+        Public Function MoveNext() As Boolean Implements IEnumerator.MoveNext
+            m_Index += 1
+            Return m_Index < m_Items.Count
+        End Function
+        Public Sub Reset() Implements IEnumerator.Reset
+            m_Index = -1
+        End Sub
+    End Class
+
+    Public Class AppointmentSubsetEnumerator
+        Inherits AppointmentEnumerator
+        Friend Sub New(items As IEnumerable(Of Appointment))
+            MyBase.New(items)
+        End Sub
+    End Class
+
+    ''' <summary>Walks a list of holidays.</summary>
+    Public Class HolidayEnumerator
+        Implements IEnumerator
+        Private ReadOnly m_Items As List(Of Holiday)
+        Private m_Index As Integer = -1
+        Friend Sub New(items As IEnumerable(Of Holiday))
+            m_Items = items.ToList()
+        End Sub
+        Public ReadOnly Property Current As Holiday
+            Get
+                Return m_Items(m_Index)
+            End Get
+        End Property
+        Private ReadOnly Property CurrentObject As Object Implements IEnumerator.Current
+            Get
+                Return Current
+            End Get
+        End Property
+        Public Function MoveNext() As Boolean Implements IEnumerator.MoveNext
+            m_Index += 1
+            Return m_Index < m_Items.Count
+        End Function
+        Public Sub Reset() Implements IEnumerator.Reset
+            m_Index = -1
+        End Sub
     End Class
 
     Public Class SelectedAppointmentsCollection
@@ -199,6 +274,9 @@ Namespace Infragistics.Win.UltraWinSchedule
                 Return Me.Cast(Of Object).ToArray()
             End Get
         End Property
+        Public Shadows Function GetEnumerator() As AppointmentEnumerator
+            Return New AppointmentEnumerator(Me)
+        End Function
         Protected Overrides Sub InsertItem(index As Integer, item As Appointment)
             MyBase.InsertItem(index, item)
             m_Info.OnAfterSelectedAppointmentsChange()
@@ -238,6 +316,9 @@ Namespace Infragistics.Win.UltraWinSchedule
 
     Public Class HolidaysCollection
         Inherits KeyedSubObjectsCollectionBase(Of Holiday)
+        Public Shadows Function GetEnumerator() As HolidayEnumerator
+            Return New HolidayEnumerator(Me)
+        End Function
         Public Overloads Function Add(startDate As Date, subject As String) As Holiday
             Dim h As New Holiday(startDate, subject)
             Add(h)
@@ -378,6 +459,7 @@ Namespace Infragistics.Win.UltraWinSchedule
     End Class
 
     Public Class VisibleDay
+        Implements ISelectableItem
         Public Sub New(day As Day)
             Me.Day = day
         End Sub
@@ -391,13 +473,20 @@ Namespace Infragistics.Win.UltraWinSchedule
 
 
     ''' <summary>The selected days, kept as a sorted set of dates.</summary>
-    Public Class SelectedDateRange
+    Public Class DateRange
         Public Sub New(startDate As Date, endDate As Date)
             Me.StartDate = startDate
             Me.EndDate = endDate
         End Sub
         Public ReadOnly Property StartDate As Date
         Public ReadOnly Property EndDate As Date
+    End Class
+
+    Public Class SelectedDateRange
+        Inherits DateRange
+        Public Sub New(startDate As Date, endDate As Date)
+            MyBase.New(startDate, endDate)
+        End Sub
     End Class
 
     Public Class SelectedDateRanges
@@ -553,7 +642,7 @@ Namespace Infragistics.Win.UltraWinSchedule
         Inherits CancelEventArgs
         Public Property NewSelectedHolidays As New List(Of Holiday)
     End Class
-    Public Delegate Sub BeforeSelectedHolidaysEventHandler(sender As Object, e As BeforeSelectedHolidaysEventArgs)
+    Public Delegate Sub BeforeSelectedHolidaysChangeEventHandler(sender As Object, e As BeforeSelectedHolidaysEventArgs)
 #End Region
 
 #Region "Calendar info and look"
@@ -599,7 +688,7 @@ Namespace Infragistics.Win.UltraWinSchedule
         Public Event BeforeDisplayAppointmentDialog As DisplayAppointmentDialogEventHandler
         Public Event BeforeSelectedDateRangeChange As BeforeSelectedDateRangeChangeEventHandler
         Public Event AfterSelectedDateRangeChange As EventHandler
-        Public Event BeforeSelectedHolidaysChange As BeforeSelectedHolidaysEventHandler
+        Public Event BeforeSelectedHolidaysChange As BeforeSelectedHolidaysChangeEventHandler
         Public Event AfterActiveDayChanged As EventHandler
         Public Event AppointmentDataError As AppointmentDataErrorEventHandler
         Public Event OwnerDataError As OwnerDataErrorEventHandler

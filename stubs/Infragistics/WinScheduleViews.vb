@@ -58,6 +58,7 @@ Namespace Infragistics.Win.UltraWinSchedule
     ''' <summary>The selected days side by side, in time slots, with their appointments.</summary>
     Public Class UltraDayView
         Inherits UltraScheduleControlBase
+        Implements ISelectionManager
 
         Private Const HeaderHeight As Integer = 22
         Private Const TimeColumnWidth As Integer = 56
@@ -70,6 +71,13 @@ Namespace Infragistics.Win.UltraWinSchedule
             Controls.Add(m_Scroll)
             AddHandler m_Scroll.ValueChanged, Sub() Invalidate()
             AppointmentEditor = New AppointmentSubjectEditor()
+        End Sub
+
+        ''' <summary>Selects the day of a visible day.</summary>
+        Public Sub SelectItem(item As Infragistics.Shared.ISelectableItem, clearExistingSelection As Boolean) Implements ISelectionManager.SelectItem
+            Dim day = TryCast(item, VisibleDay)
+            If day Is Nothing Then Return
+            CalendarInfo.SelectedDateRanges.Add(day.Date, day.Date, clearExistingSelection)
         End Sub
 
         Public Property TimeSlotInterval As TimeSlotInterval = TimeSlotInterval.ThirtyMinutes

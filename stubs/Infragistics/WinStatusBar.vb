@@ -111,6 +111,14 @@ Namespace Infragistics.Win.UltraWinStatusBar
                 Return m_Bar
             End Get
         End Property
+        ''' <summary>The width the panel needs to show its whole text (or control).</summary>
+        Public ReadOnly Property AutoSizeWidth As Integer
+            Get
+                If m_Control IsNot Nothing Then Return m_Control.Width
+                Dim font = If(m_Bar Is Nothing, Control.DefaultFont, m_Bar.Font)
+                Return TextRenderer.MeasureText(If(m_Text, String.Empty), font).Width + Padding.Width * 2 + 6
+            End Get
+        End Property
     End Class
 
     Public Class StatusPanelsCollection
@@ -126,6 +134,11 @@ Namespace Infragistics.Win.UltraWinStatusBar
         End Function
         Public Overloads Function Add(key As String, style As PanelStyle) As UltraStatusPanel
             Dim p As New UltraStatusPanel(key) With {.Style = style}
+            Add(p)
+            Return p
+        End Function
+        Public Overloads Function Add(key As String, text As String, style As PanelStyle) As UltraStatusPanel
+            Dim p As New UltraStatusPanel(key) With {.Style = style, .Text = text}
             Add(p)
             Return p
         End Function
