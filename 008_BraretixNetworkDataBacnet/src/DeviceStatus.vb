@@ -18,4 +18,13 @@ Public Enum DeviceStatus
     RequestFailed = NotOnline
     RequestTimedOut = NotOnline
     Responsive = Operational
+    Online = Operational
+    Running = Operational
+    OK = Operational
+    Offline = NotOnline
+    NoResponse = NotOnline
+    ' Guessed values (no file settles them): states beyond the device's system status codes 0 to 5.
+    Initializing = 6
+    OnlineInError = 7
+    Warning = 8
 End Enum

@@ -25,6 +25,8 @@ Public Interface IBacnetService
 
     Sub RefreshState()
 
+    Function GetDateTime() As Date
+
     ''' <summary>
     ''' The result comes back as Object, so the caller must cast it to the type passed in valueType.
     ''' </summary>

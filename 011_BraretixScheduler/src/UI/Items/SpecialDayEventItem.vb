@@ -450,7 +450,7 @@ Namespace UI.Items
             DateRangeYearEnd = DateInfo.ToYearEnum(valueEnd.Year)
         End Sub
 
-        Public Sub SetDateRange(value As DateRange)
+        Public Sub SetDateRange(value As Model.Data.DateRange)
             DateRangeDayStart = DateInfo.ToDayEnum(value.StartDate.Day)
             DateRangeMonthStart = DateInfo.ToMonthEnum(value.StartDate.Month)
             DateRangeYearStart = DateInfo.ToYearEnum(value.StartDate.Year)

@@ -1156,6 +1156,11 @@ Namespace UI.Managers
             InitializeEditorValue()
         End Sub
 
+        Private Sub BeforeDisplayAppointmentDialog(ByVal sender As Object, ByVal e As DisplayAppointmentDialogEventArgs)
+            ' The calendar's own appointment dialog is never shown: events are edited in place.
+            e.Cancel = True
+        End Sub
+
         Private Sub CalendarInfoOwnerDataError(ByVal sender As Object, ByVal e As OwnerDataErrorEventArgs)
             ' Makes the calendar show its own message box for owner, project and task data errors.
             e.ShowMessageBox = True

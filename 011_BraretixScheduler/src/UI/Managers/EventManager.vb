@@ -414,6 +414,10 @@ Namespace UI.Managers
         Private Sub CalendarInfoOwnerDataError(ByVal sender As Object, ByVal e As OwnerDataErrorEventArgs)
             e.ShowMessageBox = True
         End Sub
+        ' The calendar's own appointment dialog is never shown: events are edited in place.
+        Private Sub BeforeDisplayAppointmentDialog(ByVal sender As Object, ByVal e As DisplayAppointmentDialogEventArgs)
+            e.Cancel = True
+        End Sub
         Private Sub CalendarInfoProjectDataError(ByVal sender As Object, ByVal e As ProjectDataErrorEventArgs)
             e.ShowMessageBox = True
         End Sub

@@ -15,6 +15,7 @@ Namespace Lon.Drf
         ManufacturerDeviceClassAndSubclass = 5
         ManufacturerDeviceClassSubclassAndModel = 6
         Product = 6
+        [Global] = -2
     End Enum
 
     ''' <summary>

@@ -142,6 +142,8 @@ Public Enum LnsClassId
     TypeSpec
     FormatLocale
     FormatLocales
+    ' Guessed value (no file settles it): the next free class ID.
+    FunctionProfileTemplate
 End Enum
 
 ''' <summary>

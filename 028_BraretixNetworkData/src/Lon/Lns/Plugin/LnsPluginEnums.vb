@@ -5,6 +5,8 @@ Namespace Lon.Lns.Plugin
     ''' </summary>
     ''' <remarks></remarks>
     Public Enum CommandId
+        ' Guessed value (no file settles it): no command.
+        Unknown = 0
         'Database
         [New] = 1
         EditSource = 2
@@ -69,6 +71,7 @@ Namespace Lon.Lns.Plugin
         ''' </summary>
         [ObjectServer] = 1
         [System] = 2
+        [Device] = 3
     End Enum
 
     ''' <summary>
@@ -81,5 +84,7 @@ Namespace Lon.Lns.Plugin
         ''' </summary>
         [Device] = 3
         LonMarkObject = 4
+        ' Guessed value (no file settles it).
+        Program = 5
     End Enum
 End Namespace
