@@ -341,9 +341,9 @@ Namespace Infragistics.Win.UltraWinSchedule
             Me.Date = [date].Date
         End Sub
         Public ReadOnly Property [Date] As Date
-        Public ReadOnly Property DayOfWeek As DayOfWeek
+        Public ReadOnly Property DayOfWeek As DayOfWeekInfo
             Get
-                Return New DayOfWeek(CType(Me.Date.DayOfWeek, DayOfWeekEnum))
+                Return New DayOfWeekInfo(CType(Me.Date.DayOfWeek, DayOfWeekEnum))
             End Get
         End Property
         Public ReadOnly Property DayNumber As Integer
@@ -407,11 +407,16 @@ Namespace Infragistics.Win.UltraWinSchedule
     End Class
 
     ''' <summary>A day of the week, as a calendar object.</summary>
-    Public Class DayOfWeek
+    ' Infragistics calls this class DayOfWeek; here it has another name so that DayOfWeek stays
+    ' System.DayOfWeek in the files that import this namespace.
+    Public Class DayOfWeekInfo
         Friend Sub New(day As DayOfWeekEnum)
             DayOfTheWeek = day
         End Sub
         Public ReadOnly Property DayOfTheWeek As DayOfWeekEnum
+        Public Overrides Function ToString() As String
+            Return DayOfTheWeek.ToString()
+        End Function
     End Class
 
     Public Class Month

@@ -421,6 +421,16 @@ namespace Braretix.Network.Data.Rest.Services.V2.Bacnet
 
         public void SendProgramChangeRequest(int programInstanceId, ProgramRequest request, int pollInterval, int timeOut) { throw new NotSupportedException("Program changes are not offered by the REST API v2."); }
 
+        /// <summary>
+        /// The device's own date and time: the Local_Date and Local_Time of its device object.
+        /// </summary>
+        public System.DateTime GetDateTime()
+        {
+            var day = (DateInfo)ReadObjectProperty(DeviceObject.ObjectIdentifier, PropertyIdentifier.LocalDate, typeof(DateInfo));
+            var time = (TimeInfo)ReadObjectProperty(DeviceObject.ObjectIdentifier, PropertyIdentifier.LocalTime, typeof(TimeInfo));
+            return new System.DateTime(day.Year, day.Month, day.Day, time.Hour, time.Minute, time.Second);
+        }
+
         public void Reinitialize(ReinitializationState state, string password) { throw new NotSupportedException("Reinitialization is not offered by the REST API v2."); }
         #endregion
     }
