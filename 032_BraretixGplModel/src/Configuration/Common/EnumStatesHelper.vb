@@ -35,6 +35,14 @@ Namespace Configuration.Common
             Return states
         End Function
 
+        ''' <summary>
+        ''' The inactive then active texts: those of a boolean format, else the first two states of
+        ''' an enumeration format.
+        ''' </summary>
+        Public Shared Function GetBinaryStatesFromFormat(ByVal format As PortFormat, ByVal project As Project) As List(Of String)
+            Return GetStatesFromFormat(format, project).Take(2).ToList
+        End Function
+
     End Class
 
 End Namespace
