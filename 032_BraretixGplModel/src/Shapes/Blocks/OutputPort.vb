@@ -229,6 +229,21 @@ Namespace Shapes.Blocks
 
 #End Region
 
+#Region " Operators "
+
+        ''' <summary>
+        ''' The compilers select a block's port by comparing the IPort they are given with it.
+        ''' </summary>
+        Public Shared Operator =(ByVal port As IPort, ByVal other As OutputPort) As Boolean
+            Return port Is other
+        End Operator
+
+        Public Shared Operator <>(ByVal port As IPort, ByVal other As OutputPort) As Boolean
+            Return port IsNot other
+        End Operator
+
+#End Region
+
     End Class
 
 End Namespace

@@ -13,6 +13,27 @@ Namespace Shapes.Blocks
   Public Enum PortType
     Numeric = 1
     Enumeration = 4
+    ' The parts written for other device families name the numeric port type otherwise.
+    Analog = Numeric
+    Digital = Numeric
+    Signal = Numeric
+    Logic = Numeric
+    Configuration = Numeric
+    Real = Numeric
+    Input = Numeric
+    Number = Numeric
+    [Float] = Numeric
+    InitOnly = Numeric
+    [Double] = Numeric
+    Output = Numeric
+    Extended = Numeric
+    Hybrid = Numeric
+    Data = Numeric
+    [Property] = Numeric
+    Information = Numeric
+    General = Numeric
+    ByValue = Numeric
+    Message = Numeric
   End Enum
 
   ''' <summary>
