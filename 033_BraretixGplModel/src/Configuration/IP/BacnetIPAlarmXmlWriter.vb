@@ -43,13 +43,13 @@ Namespace Configuration.IP
                 Case prop Is ObjectToWrite.AlarmInhibitBinaryValue
                     Dim objectRef As New BacnetIPObjectReference()
                     objectRef.UseLocalDevice.Value = True
-                    objectRef.ObjectType.Value = Global.Braretix.Network.Data.Bacnet.ObjectType.Binary_Value
+                    objectRef.ObjectType.Value = Global.Braretix.Network.Data.Bacnet.ObjectType.BinaryValue
 
                     ' -1 means no binary value and is written as 4194303. Index 4 is written as
                     ' instance 5. The reader reverses both.
                     objectRef.ObjectInstance.Value = If(prop.Value = -1, 4194303, prop.Value + 1)
 
-                    objectRef.PropertyIdentifier.Value = PropertyIdentifier.Present_Value
+                    objectRef.PropertyIdentifier.Value = PropertyIdentifier.PresentValue
 
                     ' The reader looks for EventAlgorithmInhibitRef/ObjectIdentifier, so this
                     ' element name and the reference layout must stay in step with it.

@@ -46,7 +46,7 @@ Namespace Configuration.IP
 
         Public Overrides ReadOnly Property ObjectType() As ObjectType
             Get
-                Return ObjectType.OBJECT_CALENDAR
+                Return ObjectType.Calendar
             End Get
         End Property
 

@@ -120,7 +120,7 @@ Namespace Configuration.IP
         ''' </summary>
         Protected Overrides ReadOnly Property ConfigurableObjectTypes As ObjectType()
             Get
-                Return New ObjectType() {Braretix.Network.Data.Bacnet.ObjectType.MULTI_STATE_INPUT, Braretix.Network.Data.Bacnet.ObjectType.BINARY_INPUT, CType(0, Braretix.Network.Data.Bacnet.ObjectType)}
+                Return New ObjectType() {Braretix.Network.Data.Bacnet.ObjectType.MultiStateInput, Braretix.Network.Data.Bacnet.ObjectType.BinaryInput, CType(0, Braretix.Network.Data.Bacnet.ObjectType)}
             End Get
         End Property
 
@@ -132,9 +132,9 @@ Namespace Configuration.IP
         Public Overrides ReadOnly Property ObjectType As ObjectType
             Get
                 If Me.SignalInterpretation.Value = BacnetIPInputSignalInterpretation.MultiLevel Then
-                    Return Braretix.Network.Data.Bacnet.ObjectType.MULTI_STATE_INPUT
+                    Return Braretix.Network.Data.Bacnet.ObjectType.MultiStateInput
                 ElseIf Me.SignalInterpretation.Value = BacnetIPInputSignalInterpretation.Digital Then
-                    Return Braretix.Network.Data.Bacnet.ObjectType.BINARY_INPUT
+                    Return Braretix.Network.Data.Bacnet.ObjectType.BinaryInput
                 Else
                     Return CType(0, Braretix.Network.Data.Bacnet.ObjectType)
                 End If

@@ -32,8 +32,8 @@ Public Class BacnetIPHardwareInputResourceXmlWriter
         ' PersistBinaryStats is visible only for Digital inputs. COV increment and unit are
         ' visible only for analog input objects.
         ObjectToWrite.PersistBinaryStats.AddAttribute(New XmlVisibleAttribute(ObjectToWrite.SignalInterpretation.Value = BacnetIPInputSignalInterpretation.Digital))
-        ObjectToWrite.CovIncrement.AddAttribute(New XmlVisibleAttribute(ObjectToWrite.ObjectType = Network.Data.Bacnet.ObjectType.OBJECT_ANALOG_INPUT))
-        ObjectToWrite.ObjectUnit.AddAttribute(New XmlVisibleAttribute(ObjectToWrite.ObjectType = Network.Data.Bacnet.ObjectType.OBJECT_ANALOG_INPUT))
+        ObjectToWrite.CovIncrement.AddAttribute(New XmlVisibleAttribute(ObjectToWrite.ObjectType = Network.Data.Bacnet.ObjectType.AnalogInput))
+        ObjectToWrite.ObjectUnit.AddAttribute(New XmlVisibleAttribute(ObjectToWrite.ObjectType = Network.Data.Bacnet.ObjectType.AnalogInput))
     End Sub
 
     Protected Overrides Sub EndWriteToXmlNode(rootNode As XmlNode)
@@ -59,7 +59,7 @@ Public Class BacnetIPHardwareInputResourceXmlWriter
     End Sub
 
     Private Sub WriteStateTexts(node As XmlNode)
-        If ObjectToWrite.ObjectType = Network.Data.Bacnet.ObjectType.OBJECT_MULTI_STATE_INPUT Then
+        If ObjectToWrite.ObjectType = Network.Data.Bacnet.ObjectType.MultiStateInput Then
             ' When the format yields no states, the binary states are used with no format, so a
             ' multi-state input still gets texts.
             Dim states As List(Of String) = Common.EnumStatesHelper.GetStatesFromFormat(DirectCast(ObjectToWrite, ResourceUsageInfo).ResourceFormat, DirectCast(ObjectToWrite, ResourceUsageInfo).Project)
@@ -83,7 +83,7 @@ Public Class BacnetIPHardwareInputResourceXmlWriter
     End Sub
 
     Private Sub WriteTrueAndFalseTexts(node As XmlNode)
-        If ObjectToWrite.ObjectType = Network.Data.Bacnet.ObjectType.OBJECT_BINARY_INPUT Then
+        If ObjectToWrite.ObjectType = Network.Data.Bacnet.ObjectType.BinaryInput Then
             Dim states As List(Of String) = Common.EnumStatesHelper.GetBinaryStatesFromFormat(DirectCast(ObjectToWrite, ResourceUsageInfo).ResourceFormat, DirectCast(ObjectToWrite, ResourceUsageInfo).Project)
             ' Index 0 is the inactive text and index 1 the active text. Fewer than two states
             ' throws ArgumentOutOfRangeException.

@@ -37,10 +37,10 @@ Public Class BacnetIPHardwareOutputResourceXmlWriter
             BacnetIPOutputSignalType.Floating}.Contains(ObjectToWrite.SignalType.Value) AndAlso ObjectToWrite.GetDuoMode() <> Blocks.Common.DuoMode.None))
         ' COV increment and unit are visible only for analog output objects, and minimum on/off
         ' times only for binary output objects.
-        ObjectToWrite.CovIncrement.AddAttribute(New XmlVisibleAttribute(ObjectToWrite.ObjectType = Network.Data.Bacnet.ObjectType.OBJECT_ANALOG_OUTPUT))
-        ObjectToWrite.ObjectUnit.AddAttribute(New XmlVisibleAttribute(ObjectToWrite.ObjectType = Network.Data.Bacnet.ObjectType.OBJECT_ANALOG_OUTPUT))
-        ObjectToWrite.MinimumOnTime.AddAttribute(New XmlVisibleAttribute(ObjectToWrite.ObjectType = Network.Data.Bacnet.ObjectType.OBJECT_BINARY_OUTPUT))
-        ObjectToWrite.MinimumOffTime.AddAttribute(New XmlVisibleAttribute(ObjectToWrite.ObjectType = Network.Data.Bacnet.ObjectType.OBJECT_BINARY_OUTPUT))
+        ObjectToWrite.CovIncrement.AddAttribute(New XmlVisibleAttribute(ObjectToWrite.ObjectType = Network.Data.Bacnet.ObjectType.AnalogOutput))
+        ObjectToWrite.ObjectUnit.AddAttribute(New XmlVisibleAttribute(ObjectToWrite.ObjectType = Network.Data.Bacnet.ObjectType.AnalogOutput))
+        ObjectToWrite.MinimumOnTime.AddAttribute(New XmlVisibleAttribute(ObjectToWrite.ObjectType = Network.Data.Bacnet.ObjectType.BinaryOutput))
+        ObjectToWrite.MinimumOffTime.AddAttribute(New XmlVisibleAttribute(ObjectToWrite.ObjectType = Network.Data.Bacnet.ObjectType.BinaryOutput))
     End Sub
 
     ''' <summary>
@@ -86,7 +86,7 @@ Public Class BacnetIPHardwareOutputResourceXmlWriter
     End Sub
 
     Private Sub WriteTrueAndFalseTexts(node As XmlNode)
-        If ObjectToWrite.ObjectType = Network.Data.Bacnet.ObjectType.OBJECT_BINARY_OUTPUT Then
+        If ObjectToWrite.ObjectType = Network.Data.Bacnet.ObjectType.BinaryOutput Then
             Dim states As List(Of String) = Common.EnumStatesHelper.GetBinaryStatesFromFormat(DirectCast(ObjectToWrite, ResourceUsageInfo).ResourceFormat, DirectCast(ObjectToWrite, ResourceUsageInfo).Project)
             ' Index 0 is the inactive text and index 1 the active text. Fewer than two states
             ' throws ArgumentOutOfRangeException.

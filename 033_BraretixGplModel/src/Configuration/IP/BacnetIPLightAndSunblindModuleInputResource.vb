@@ -118,7 +118,7 @@ Namespace Configuration.IP
             Get
                 ' A multi-state input, consistent with the multi-state alarm created as the
                 ' default.
-                Return Network.Data.Bacnet.ObjectType.OBJECT_MULTI_STATE_INPUT
+                Return Network.Data.Bacnet.ObjectType.MultiStateInput
             End Get
         End Property
 

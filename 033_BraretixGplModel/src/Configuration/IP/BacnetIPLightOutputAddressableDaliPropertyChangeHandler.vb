@@ -59,14 +59,14 @@ Namespace Configuration.IP
         Private Sub OnPowerOnLevelModeChanged(e As ResourcePropertyChangedEventArgs)
             ' Rebuild only when Percentage is entered or left. Switching between two
             ' non-percentage modes leaves the level property as it is.
-            If (e.OldValue = LightDimmingLevelMode.Percentage) <> (e.NewValue = LightDimmingLevelMode.Percentage) Then
+            If (e.OldValue = LightDimmingLevelMode.SpecificLevel) <> (e.NewValue = LightDimmingLevelMode.SpecificLevel) Then
                 'Value percentage to dimming level or dimming level to percentage
                 BacnetIPLightAndSunblindResourceHelper.ConfigureProperty(Resource, GetPowerOnLevelPropertyInfo(Resource.PowerOnLevel.Value, 0.1, 100))
             End If
         End Sub
 
         Private Sub OnSystemFailLevelModeChanged(e As ResourcePropertyChangedEventArgs)
-            If (e.OldValue = LightDimmingLevelMode.Percentage) <> (e.NewValue = LightDimmingLevelMode.Percentage) Then
+            If (e.OldValue = LightDimmingLevelMode.SpecificLevel) <> (e.NewValue = LightDimmingLevelMode.SpecificLevel) Then
                 'Value percentage to dimming level or dimming level to percentage
                 BacnetIPLightAndSunblindResourceHelper.ConfigureProperty(Resource, GetSystemFailLevelPropertyInfo(Resource.SystemFailLevel.Value, 0.1, 100))
             End If
@@ -100,7 +100,7 @@ Namespace Configuration.IP
             ' against 0.1..100 becomes "100".
             XmlTools.SetAttributeValue("value", node, If(currentValue < minimumValue OrElse currentValue > maximumValue, maximumValue.ToString(), currentValue.ToString))
             ' The level value is forced whenever the mode is not Percentage.
-            XmlTools.SetAttributeValue("forceValue", node, (Resource.PowerOnLevelMode.Value <> LightDimmingLevelMode.Percentage).ToString)
+            XmlTools.SetAttributeValue("forceValue", node, (Resource.PowerOnLevelMode.Value <> LightDimmingLevelMode.SpecificLevel).ToString)
             XmlTools.SetAttributeValue("tag", node, "Configuration")
             Return New LightAndSunblindPropertyInfo(node)
         End Function
@@ -128,7 +128,7 @@ Namespace Configuration.IP
             XmlTools.SetAttributeValue("minValue", node, minimumValue)
             XmlTools.SetAttributeValue("maxValue", node, maximumValue)
             XmlTools.SetAttributeValue("value", node, If(currentValue < minimumValue OrElse currentValue > maximumValue, maximumValue.ToString(), currentValue.ToString))
-            XmlTools.SetAttributeValue("forceValue", node, (Resource.SystemFailLevelMode.Value <> LightDimmingLevelMode.Percentage).ToString)
+            XmlTools.SetAttributeValue("forceValue", node, (Resource.SystemFailLevelMode.Value <> LightDimmingLevelMode.SpecificLevel).ToString)
             XmlTools.SetAttributeValue("tag", node, "Configuration")
             Return New LightAndSunblindPropertyInfo(node)
         End Function
@@ -165,7 +165,7 @@ Namespace Configuration.IP
         ''' element type.
         ''' </summary>
         Protected Function GetPowerOnLevelElementName() As String
-            If Resource.PowerOnLevelMode.Value = LightDimmingLevelMode.Percentage Then
+            If Resource.PowerOnLevelMode.Value = LightDimmingLevelMode.SpecificLevel Then
                 Return "UserProperty"
             Else
                 Return "SystemProperty"
@@ -176,7 +176,7 @@ Namespace Configuration.IP
         ''' Same rule as the power-on level, driven by SystemFailLevelMode.
         ''' </summary>
         Protected Function GetSystemFailLevelElementName() As String
-            If Resource.SystemFailLevelMode.Value = LightDimmingLevelMode.Percentage Then
+            If Resource.SystemFailLevelMode.Value = LightDimmingLevelMode.SpecificLevel Then
                 Return "UserProperty"
             Else
                 Return "SystemProperty"

@@ -423,7 +423,7 @@ Namespace Configuration.IP
             Get
                 ' Both types are listed because ObjectType switches between binary and analog with
                 ' OutputType.
-                Return {Braretix.Network.Data.Bacnet.ObjectType.OBJECT_BINARY_OUTPUT, Braretix.Network.Data.Bacnet.ObjectType.OBJECT_ANALOG_OUTPUT}
+                Return {Braretix.Network.Data.Bacnet.ObjectType.BinaryOutput, Braretix.Network.Data.Bacnet.ObjectType.AnalogOutput}
             End Get
         End Property
 
@@ -435,9 +435,9 @@ Namespace Configuration.IP
                 ' Only OnOff maps to a binary output. Dimmable, PowerOnOff and every other type
                 ' map to analog.
                 If OutputType.Value = LightAndSunblindOutputType.OnOff Then
-                    Return Braretix.Network.Data.Bacnet.ObjectType.OBJECT_BINARY_OUTPUT
+                    Return Braretix.Network.Data.Bacnet.ObjectType.BinaryOutput
                 Else
-                    Return Braretix.Network.Data.Bacnet.ObjectType.OBJECT_ANALOG_OUTPUT
+                    Return Braretix.Network.Data.Bacnet.ObjectType.AnalogOutput
                 End If
             End Get
         End Property
@@ -449,7 +449,7 @@ Namespace Configuration.IP
         Protected Overrides Sub InternalSave()
             MyBase.InternalSave()
             'Object present
-            If ObjectType = Bacnet.ObjectType.OBJECT_BINARY_OUTPUT Then
+            If ObjectType = Bacnet.ObjectType.BinaryOutput Then
                 ' The binary format depends only on the object type. The unit is ignored for OnOff
                 ' outputs.
                 Me.ResourceFormat = New BooleanFormat("ON", "OFF")

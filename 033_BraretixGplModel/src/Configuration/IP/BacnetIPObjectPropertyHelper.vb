@@ -20,7 +20,7 @@ Namespace Configuration.IP
         ''' <exception cref="PropertyReadFailureException">Thrown when at least one to the property reading result in an Error.</exception>   
         Public Shared Function ReadObjectProperties(ByVal resource As IBacnetObjectInfoProvider, ByVal ParamArray properties() As PropertyIdentifier) As Dictionary(Of PropertyIdentifier, Object)
             ' Defaults to ThrowException, so any property read error throws.
-            Return ReadObjectProperties(resource, ReadPropertyErrorMode.ThrowException, properties)
+            Return ReadObjectProperties(resource, ReadPropertyErrorMode.ThrowIfAnyFailed, properties)
         End Function
 
         ''' <summary>
@@ -61,7 +61,7 @@ Namespace Configuration.IP
             For Each kvp In properties
                 Dim prop As New ObjectPropertyReference(resource.GetObjectIdentifier(), kvp.Key)
                 Select Case kvp.Key
-                    Case PropertyIdentifier.Present_Value
+                    Case PropertyIdentifier.PresentValue
                         ' Only Present_Value keeps the given priority and converts the value
                         ' through GetPresentValueToWrite. Every other property is written with
                         ' priority -1.

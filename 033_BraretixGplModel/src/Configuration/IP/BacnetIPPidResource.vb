@@ -47,7 +47,7 @@ Public Class BacnetIPPidResource
 
     Public Overrides ReadOnly Property ObjectType As ObjectType
         Get
-            Return ObjectType.PidLoop
+            Return ObjectType.[Loop]
         End Get
     End Property
 

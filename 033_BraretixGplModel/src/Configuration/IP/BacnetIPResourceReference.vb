@@ -151,9 +151,9 @@ Public Class BacnetIPResourceReference
         End If
         Dim objectResource = TryCast(resource, BacnetIPObjectResource)
         If objectResource IsNot Nothing Then
-            Return objectResource.ObjectType <> Network.Data.Bacnet.ObjectType.OBJECT_ANALOG_INPUT AndAlso
-                   objectResource.ObjectType <> Network.Data.Bacnet.ObjectType.OBJECT_BINARY_INPUT AndAlso
-                   objectResource.ObjectType <> Network.Data.Bacnet.ObjectType.OBJECT_MULTI_STATE_INPUT
+            Return objectResource.ObjectType <> Network.Data.Bacnet.ObjectType.AnalogInput AndAlso
+                   objectResource.ObjectType <> Network.Data.Bacnet.ObjectType.BinaryInput AndAlso
+                   objectResource.ObjectType <> Network.Data.Bacnet.ObjectType.MultiStateInput
         End If
         Return True
     End Function

@@ -120,7 +120,7 @@ Namespace Configuration.IP
         ''' </summary>
         Protected Overrides ReadOnly Property ConfigurableObjectTypes As ObjectType()
             Get
-                Return {ObjectType.BacnetBinaryInput, ObjectType.BacnetAnalogInput}
+                Return {ObjectType.BinaryInput, ObjectType.AnalogInput}
             End Get
         End Property
 
@@ -134,9 +134,9 @@ Namespace Configuration.IP
                 ' input.
                 Select Case InputType.Value
                     Case SmartVueInputType.Occupancy
-                        Return ObjectType.BacnetBinaryInput
+                        Return ObjectType.BinaryInput
                 End Select
-                Return ObjectType.BacnetAnalogInput
+                Return ObjectType.AnalogInput
             End Get
         End Property
 

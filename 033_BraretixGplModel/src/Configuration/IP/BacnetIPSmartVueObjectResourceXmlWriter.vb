@@ -33,8 +33,8 @@ Namespace Configuration.IP
         ''' </summary>
         Protected Overrides Sub BeginWriteToXmlNode(rootNode As XmlNode)
             MyBase.BeginWriteToXmlNode(rootNode)
-            ObjectToWrite.CovIncrement.AddAttribute(New XmlVisibleAttribute(ObjectToWrite.ObjectType = BacnetObjectType.OBJECT_ANALOG_VALUE))
-            ObjectToWrite.ObjectUnit.AddAttribute(New XmlVisibleAttribute(ObjectToWrite.ObjectType = BacnetObjectType.OBJECT_ANALOG_VALUE))
+            ObjectToWrite.CovIncrement.AddAttribute(New XmlVisibleAttribute(ObjectToWrite.ObjectType = ObjectType.AnalogValue))
+            ObjectToWrite.ObjectUnit.AddAttribute(New XmlVisibleAttribute(ObjectToWrite.ObjectType = ObjectType.AnalogValue))
         End Sub
 
         ''' <summary>
