@@ -67,6 +67,9 @@ Namespace Properties
     Frozen
     Reconfigure
     None
+    Forbidden
+    Calculated
+    Busy
   End Enum
 #End Region
 

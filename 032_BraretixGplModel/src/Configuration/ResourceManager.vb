@@ -127,6 +127,13 @@ Namespace Configuration
       m_UnsupportedResources = New List(Of ResourceUsageInfo)()
     End Sub
 
+    ''' <summary>
+    ''' Creates the next available resource of a type, for no resource user.
+    ''' </summary>
+    Public Function CreateNextResource(ByVal resourceType As System.Type) As ResourceUsageInfo
+      Return CreateNextResource(resourceType, Nothing)
+    End Function
+
     Public Function CreateNextResource(ByVal resourceType As System.Type, ByVal resourceUser As IResourceUser) As ResourceUsageInfo
       Return m_UsedResources.CreateNextResourceUsageInfo(resourceType, resourceUser, String.Empty, 0)
     End Function

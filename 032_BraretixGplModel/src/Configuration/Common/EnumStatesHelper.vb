@@ -36,6 +36,14 @@ Namespace Configuration.Common
         End Function
 
         ''' <summary>
+        ''' The states of the format, or a copy of the default texts when the format gives none.
+        ''' </summary>
+        Public Shared Function GetStatesFromFormat(ByVal format As PortFormat, ByVal project As Project, ByVal ParamArray defaultTexts() As String) As List(Of String)
+            Dim states As List(Of String) = GetStatesFromFormat(format, project)
+            Return If(states.Count = 0, New List(Of String)(defaultTexts), states)
+        End Function
+
+        ''' <summary>
         ''' The inactive then active texts: those of a boolean format, else the first two states of
         ''' an enumeration format.
         ''' </summary>

@@ -285,6 +285,9 @@ Namespace Platforms.Common.DeviceTemplates
 
   Public Enum DeviceFileComponentFormatParameter
     Index = 1
+    ResourceNumber = 2
+    InstanceId = 3
+    ObjectInstance = 4
   End Enum
 
   Public Interface ISupportsDeviceTemplate

@@ -214,7 +214,7 @@ Namespace Configuration.IP
             If TypeOf ResourceFormat Is EnumFormat Then
                 ' Only an enum format is switched to FromView; a BooleanFormat keeps its current
                 ' lookup method. The multi-state value sets UserDefined instead.
-                DirectCast(ResourceFormat, EnumFormat).LookupMethod = EnumLookupMethod.FromView
+                DirectCast(ResourceFormat, EnumFormat).LookupMethod = EnumLookupMethod.ByMemberIndex
             End If
         End Sub
 

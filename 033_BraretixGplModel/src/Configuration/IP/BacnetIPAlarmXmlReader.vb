@@ -58,7 +58,7 @@ Namespace Configuration.IP
                             'If it is 4194303 then no binary value is used (read from device at 4194303)
                             If (CDbl(splitText(1)) = 4194303) Then
                                 ObjectToRead.AlarmInhibitBinaryValue.Value = -1
-                                DirectCast(ObjectToRead.AlarmInhibitBinaryValue, GenericObjectProperty(Of Integer)).Save()
+                                DirectCast(ObjectToRead.AlarmInhibitBinaryValue, GenericProperty(Of Integer)).Save()
                             Else
                                 ' dbIndexes stays Nothing when the resource, project or device
                                 ' platform is missing, which forces -1 below.
@@ -83,7 +83,7 @@ Namespace Configuration.IP
                                     ObjectToRead.AlarmInhibitBinaryValue.Value = -1
                                 End If
 
-                                DirectCast(ObjectToRead.AlarmInhibitBinaryValue, GenericObjectProperty(Of Integer)).Save()
+                                DirectCast(ObjectToRead.AlarmInhibitBinaryValue, GenericProperty(Of Integer)).Save()
                             End If
 
                             Exit Sub

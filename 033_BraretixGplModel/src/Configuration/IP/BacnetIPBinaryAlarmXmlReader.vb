@@ -36,7 +36,7 @@ Namespace Configuration.IP
                         ObjectToRead.AlarmValue.Value = String.Equals(alarmValueNode.InnerText, "Active", StringComparison.OrdinalIgnoreCase)
                         ' Save persists the value that was just set, matching the other reads that
                         ' store values directly.
-                        DirectCast(ObjectToRead.AlarmValue, GenericObjectProperty(Of Boolean)).Save()
+                        DirectCast(ObjectToRead.AlarmValue, GenericProperty(Of Boolean)).Save()
                     End If
 
                 Case Else

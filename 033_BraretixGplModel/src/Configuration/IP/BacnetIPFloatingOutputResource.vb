@@ -184,7 +184,7 @@ Namespace Configuration.IP
             ' The flag stops re-entry, because the relation updates and notifications below can
             ' raise property changes on this resource again. Nothing is relinked while
             ' deserializing or renumbering.
-            If Not m_ManualChange AndAlso Not Deserializing AndAlso ResourceRenumberStatus <> ResourceRenumberStatus.Active Then
+            If Not m_ManualChange AndAlso Not Deserializing AndAlso ResourceRenumberStatus <> ResourceRenumberStatus.IntermediateStep Then
                 m_ManualChange = True
                 Try
                     inhibitAutoCheck = True
@@ -244,7 +244,7 @@ Namespace Configuration.IP
 
             If ResourceManager IsNot Nothing Then
                 If hwInput IsNot Nothing Then
-                    ResourceManager.AddRelation(Me, hwInput, ResourceRelationshipType.UseResourceOutput)
+                    ResourceManager.AddRelation(Me, hwInput, ResourceRelationshipType.SingleOwnership)
                 End If
             End If
 
@@ -475,7 +475,7 @@ Namespace Configuration.IP
                     targetOutput = CType(prj.ResourceManager.CreateNextResource(GetType(BacnetIPFloatingOutputResource), Nothing, String.Empty, True, 0, (targetModule.Index + 1) * 100), BacnetIPFloatingOutputResource)
                     ' Candidates must currently be Analog and able to switch to Floating, a
                     ' stricter test than the selection list uses.
-                    candidatesOutputs = targetModule.GetOutputResources.Where(Function(output) output.SignalType.Value = BacnetIPOutputSignalType.Analog AndAlso output.SupportsSignalType(BacnetIPOutputSignalType.Floating)).ToList()
+                    candidatesOutputs = targetModule.GetOutputResources.Where(Function(output) output.SignalType.Value = BacnetIPOutputSignalType.Unassigned AndAlso output.SupportsSignalType(BacnetIPOutputSignalType.Floating)).ToList()
 
 
                     ObjectPropertyBindingHelper.DisposeContainerIncommingBindings(targetOutput, True)
@@ -483,7 +483,7 @@ Namespace Configuration.IP
                     Me.CopyTo(targetOutput)
                     ' The module relation is added before the outputs are assigned, so the new
                     ' resource already has its module when its output changes are handled.
-                    prj.ResourceManager.AddRelation(targetModule, targetOutput, ResourceRelationshipType.UsedBy)
+                    prj.ResourceManager.AddRelation(targetModule, targetOutput, ResourceRelationshipType.SingleOwnership)
 
                     ' Reuse this resource's output numbers when those outputs are candidates on
                     ' the target module. Removing each pick from the list keeps close and open

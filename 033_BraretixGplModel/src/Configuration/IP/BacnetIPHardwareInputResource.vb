@@ -1683,8 +1683,8 @@ Namespace Configuration.IP
                                 Me.Offset.SetBaseUnits(UnitsManager.GetUnit(EngineeringUnits.DeltaDegreesCelsius))
                             ElseIf Me.ObjectUnit.Value = EngineeringUnits.DegreesFahrenheit Then
                                 Me.Offset.SetBaseUnits(UnitsManager.GetUnit(EngineeringUnits.DeltaDegreesFahrenheit))
-                            ElseIf Me.ObjectUnit.Value = EngineeringUnits.KelvinDegrees Then
-                                Me.Offset.SetBaseUnits(UnitsManager.GetUnit(EngineeringUnits.DeltaKelvinDegrees))
+                            ElseIf Me.ObjectUnit.Value = EngineeringUnits.DegreesKelvin Then
+                                Me.Offset.SetBaseUnits(UnitsManager.GetUnit(EngineeringUnits.DeltaDegreesKelvin))
                             Else
                                 Me.Offset.SetBaseUnits(UnitFromObject)
                             End If
@@ -2470,20 +2470,20 @@ Namespace Configuration.IP
         Private Sub AssignResourceFormatLookupMethod()
             Select Case True
                 Case TypeOf Me.ResourceFormat Is BooleanFormat
-                    Dim lookupMethod As EnumLookupMethod = EnumLookupMethod.Default
+                    Dim lookupMethod As EnumLookupMethod = EnumLookupMethod.ByMemberValue
                     If Me.SignalInterpretation.Value = BacnetIPInputSignalInterpretation.MultiLevel Then
-                        lookupMethod = EnumLookupMethod.Index
+                        lookupMethod = EnumLookupMethod.ByMemberNumber
                     End If
 
                     CType(Me.ResourceFormat, BooleanFormat).LookupMethod = lookupMethod
                 Case TypeOf Me.ResourceFormat Is EnumFormat
-                    Dim lookupMethod As EnumLookupMethod = EnumLookupMethod.Default
+                    Dim lookupMethod As EnumLookupMethod = EnumLookupMethod.ByMemberValue
                     If Me.SignalInterpretation.Value = BacnetIPInputSignalInterpretation.MultiLevel Then
-                        lookupMethod = EnumLookupMethod.Index
+                        lookupMethod = EnumLookupMethod.ByMemberNumber
                     End If
 
                     If Me.SignalInterpretation.Value = BacnetIPInputSignalInterpretation.Digital Then
-                        lookupMethod = EnumLookupMethod.Boolean
+                        lookupMethod = EnumLookupMethod.ByMemberIndex
                     End If
 
                     CType(Me.ResourceFormat, EnumFormat).LookupMethod = lookupMethod

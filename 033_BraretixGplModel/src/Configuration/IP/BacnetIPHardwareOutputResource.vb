@@ -626,7 +626,7 @@ Namespace Configuration.IP
             ' The read-only flag and enum provider are removed first so the value can be written.
             ' The read-only flag is then re-applied, which makes the signal type read-only for as
             ' long as the pair exists.
-            If SupportsSignalType(BacnetIPOutputSignalType.Floating) AndAlso TypeOf relation.FromResource Is BacnetIPFloatingOutputResource AndAlso relation.Type = ResourceRelationshipType.Mandatory Then
+            If SupportsSignalType(BacnetIPOutputSignalType.Floating) AndAlso TypeOf relation.FromResource Is BacnetIPFloatingOutputResource AndAlso relation.Type = ResourceRelationshipType.SingleOwnership Then
                 UpdateSignalTypeReadOnlyState(ConfigurationAction.Reset)
                 UpdateSignalTypeCustomEnumProvider(ConfigurationAction.Reset)
                 SignalType.Value = BacnetIPOutputSignalType.Floating
@@ -640,7 +640,7 @@ Namespace Configuration.IP
             ' When the floating pair is dissolved the output falls back to Unassigned. If the
             ' floating resource has already left the project, the signal type is saved at once, so
             ' the reset does not wait for a later Save or Cancel.
-            If TypeOf relation.FromResource Is BacnetIPFloatingOutputResource AndAlso relation.Type = ResourceRelationshipType.Mandatory Then
+            If TypeOf relation.FromResource Is BacnetIPFloatingOutputResource AndAlso relation.Type = ResourceRelationshipType.SingleOwnership Then
                 UpdateSignalTypeReadOnlyState(ConfigurationAction.Reset)
                 UpdateSignalTypeCustomEnumProvider(ConfigurationAction.Reset)
                 SignalType.Value = BacnetIPOutputSignalType.Unassigned
@@ -949,7 +949,7 @@ Namespace Configuration.IP
             If TypeOf ResourceFormat Is EnumFormat Then
                 Dim lookupMethod As EnumLookupMethod = Nothing
                 If SignalType.Value = BacnetIPOutputSignalType.Digital Then
-                    lookupMethod = EnumLookupMethod.BinaryDigital
+                    lookupMethod = EnumLookupMethod.ByMemberIndex
                 End If
                 CType(ResourceFormat, EnumFormat).LookupMethod = lookupMethod
             End If
@@ -971,7 +971,7 @@ Namespace Configuration.IP
                     If SignalType.Value = BacnetIPOutputSignalType.Floating Then
                         Dim relations As List(Of ResourceRelationship) = GetRelationsAsTarget()
                         For Each relation As ResourceRelationship In relations
-                            If relation.Type = ResourceRelationshipType.Mandatory AndAlso TypeOf relation.FromResource Is BacnetIPFloatingOutputResource Then
+                            If relation.Type = ResourceRelationshipType.SingleOwnership AndAlso TypeOf relation.FromResource Is BacnetIPFloatingOutputResource Then
                                 readOnlyAttributeValue = True
                                 Exit For
                             End If
@@ -1156,7 +1156,7 @@ Namespace Configuration.IP
                     Case BacnetIPOutputSignalType.Analog0To20Milliamps
                         rangeProperties.Remove([Default])
                         rangeProperties.ForEach(Sub(prop As PropertyWithUnits(Of Single))
-                                                    prop.SetBaseUnits(UnitsManager.GetUnit(EngineeringUnits.Milliamps))
+                                                    prop.SetBaseUnits(UnitsManager.GetUnit(EngineeringUnits.Milliamperes))
                                                 End Sub)
                         rangeProperties.ForEach(Sub(prop As PropertyWithUnits(Of Single))
                                                     prop.AddAttribute(New RangeAttribute(0, 20))

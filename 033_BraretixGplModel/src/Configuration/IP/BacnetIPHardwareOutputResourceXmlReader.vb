@@ -22,7 +22,7 @@ Public Class BacnetIPHardwareOutputResourceXmlReader
     Protected Overrides Sub ReadPropertyFromXmlNode(prop As ObjectProperty, parentNode As XmlNode)
         ' For Analog outputs, only properties that already hold a value are read. Every other
         ' signal type reads all properties.
-        If ObjectToRead.SignalType.Value <> BacnetIPOutputSignalType.Analog OrElse prop.Value IsNot Nothing Then
+        If ObjectToRead.SignalType.Value <> BacnetIPOutputSignalType.Unassigned OrElse prop.Value IsNot Nothing Then
             If prop Is ObjectToRead.Default Then
                 If ObjectToRead.SignalType.Value = BacnetIPOutputSignalType.Digital OrElse ObjectToRead.SignalType.Value = BacnetIPOutputSignalType.Floating Then
                     ' For Digital and Floating outputs, the default is stored as

@@ -34,7 +34,7 @@ Public Class BacnetIPHardwareOutputResourceXmlWriter
         ObjectToWrite.DuoUseTriac.AddAttribute(New XmlVisibleAttribute(
             {BacnetIPOutputSignalType.Digital,
             BacnetIPOutputSignalType.PulseWidthModulation,
-            BacnetIPOutputSignalType.Floating}.Contains(ObjectToWrite.SignalType.Value) AndAlso ObjectToWrite.GetDuoMode() <> Blocks.Common.DuoMode.None))
+            BacnetIPOutputSignalType.Floating}.Contains(ObjectToWrite.SignalType.Value) AndAlso ObjectToWrite.GetDuoMode() <> BacnetIPDigitalOutputDuoMode.NotSelectable))
         ' COV increment and unit are visible only for analog output objects, and minimum on/off
         ' times only for binary output objects.
         ObjectToWrite.CovIncrement.AddAttribute(New XmlVisibleAttribute(ObjectToWrite.ObjectType = Network.Data.Bacnet.ObjectType.AnalogOutput))

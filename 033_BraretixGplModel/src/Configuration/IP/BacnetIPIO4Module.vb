@@ -246,7 +246,7 @@ Namespace Configuration.IP
                 ' it through its relations.
                 Dim io As BacnetIPHardwareInputResource = ResourceManager.CreateInactiveResource(GetType(BacnetIPHardwareInputResource), (Index + 1) * 100 + inputInfo.Index)
 
-                ResourceManager.AddRelation(Me, io, ResourceRelationshipType.Owner)
+                ResourceManager.AddRelation(Me, io, ResourceRelationshipType.SingleOwnership)
                 io.SetupInitialSupportedSignalInterpretation()
             Next
         End Sub
@@ -255,7 +255,7 @@ Namespace Configuration.IP
             For Each outputInfo As BacnetIPIOHardwareOutputInfo In moduleInfo.Outputs
                 Dim io As BacnetIPHardwareOutputResource = ResourceManager.CreateInactiveResource(GetType(BacnetIPHardwareOutputResource), (Index + 1) * 100 + outputInfo.Index)
 
-                ResourceManager.AddRelation(Me, io, ResourceRelationshipType.Owner)
+                ResourceManager.AddRelation(Me, io, ResourceRelationshipType.SingleOwnership)
                 io.SetupInitialSupportedSignalType()
             Next
         End Sub
@@ -266,7 +266,7 @@ Namespace Configuration.IP
             ' Passes the module's base number (Index + 1) * 100 so the pair is numbered with this
             ' module's channels.
             floatingResource = ResourceManager.CreateNextResource(GetType(BacnetIPFloatingOutputResource), Nothing, String.Empty, True, 0, (Index + 1) * 100)
-            ResourceManager.AddRelation(Me, floatingResource, ResourceRelationshipType.Owner)
+            ResourceManager.AddRelation(Me, floatingResource, ResourceRelationshipType.SingleOwnership)
 
             Return floatingResource
         End Function

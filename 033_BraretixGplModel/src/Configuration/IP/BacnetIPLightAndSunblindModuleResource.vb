@@ -260,7 +260,7 @@ Namespace Configuration.IP
             ' Find missing inputs
             Dim missings As List(Of ModuleInputInfo) = New List(Of ModuleInputInfo)()
 
-            For Each input In moduleInfo.ModuleInputs
+            For Each input As ModuleInputInfo In moduleInfo.ModuleInputs
                 ' Children are matched by TypeId. Only the first match is taken, so if two
                 ' children share a TypeId, one is kept and the other stays in the list and is
                 ' deleted.
@@ -287,7 +287,7 @@ Namespace Configuration.IP
             ' Create missing inputs
             Dim index As Integer = 0
 
-            For Each input In missings
+            For Each input As ModuleInputInfo In missings
                 ' The limit of 16 counts this resource type across the whole manager, not just
                 ' this module. It is checked before each creation, so when it throws, the
                 ' resources already created in this loop remain.
@@ -309,7 +309,7 @@ Namespace Configuration.IP
                 sensor.Save()
                 ' This relation is how GetRelationsAsSource later finds the child for renumbering,
                 ' address updates and reassignment.
-                ResourceManager.AddRelation(Me, sensor, ResourceRelationshipType.SourceCreatedDestination)
+                ResourceManager.AddRelation(Me, sensor, ResourceRelationshipType.SingleOwnership)
                 index += 1
             Next
         End Sub
@@ -353,7 +353,7 @@ Namespace Configuration.IP
             ' Find missing outputs
             Dim missings As List(Of LightOutputInfo) = New List(Of LightOutputInfo)()
 
-            For Each input In moduleInfo.LightOutputs
+            For Each input As LightOutputInfo In moduleInfo.LightOutputs
                 Dim foundInput = existingLightOutputResources.Find(Function(i) i.TypeId.Value = input.TypeId)
                 If foundInput IsNot Nothing Then
                     ' Update number and delete from existing
@@ -373,7 +373,7 @@ Namespace Configuration.IP
             ' Create missing outputs
             Dim index As Integer = 0
 
-            For Each input In missings
+            For Each input As LightOutputInfo In missings
                 ' Same project-wide limit of 16 as for inputs, applied to light outputs.
                 If ResourceManager.GetResources(GetType(BacnetIPLightOutputResource), True).Count >= 16 Then
                     Dim message As String = String.Format(My.Resources.Model_Strings.ResourceUsageCollection_GetFirstResourceIndex_NoMoreResource, ResourceManager.GetResourceDisplayName(GetType(BacnetIPLightOutputResource)), 16)
@@ -388,7 +388,7 @@ Namespace Configuration.IP
                 output.ProgrammerName.Value = input.Name
                 output.ConfigureProperties(input)
                 output.Save()
-                ResourceManager.AddRelation(Me, output, ResourceRelationshipType.SourceCreatedDestination)
+                ResourceManager.AddRelation(Me, output, ResourceRelationshipType.SingleOwnership)
                 index += 1
             Next
         End Sub
@@ -408,7 +408,7 @@ Namespace Configuration.IP
             ' Find missing outputs
             Dim missings As PowerList(Of SunblindOutputInfo) = New PowerList(Of SunblindOutputInfo)()
 
-            For Each input In moduleInfo.SunblindOutputs
+            For Each input As SunblindOutputInfo In moduleInfo.SunblindOutputs
                 Dim foundInput = existingSunblindOutputResources.Find(Function(i) i.TypeId.Value = input.TypeId)
                 If foundInput IsNot Nothing Then
                     ' Update number and delete from existing
@@ -428,7 +428,7 @@ Namespace Configuration.IP
             ' Create missing outputs
             Dim index As Integer = 0
 
-            For Each input In missings
+            For Each input As SunblindOutputInfo In missings
                 ' Same project-wide limit of 16, applied to sunblind outputs.
                 If ResourceManager.GetResources(GetType(BacnetIPSunblindOutputResource), True).Count >= 16 Then
                     Dim message As String = String.Format(My.Resources.Model_Strings.ResourceUsageCollection_GetFirstResourceIndex_NoMoreResource, ResourceManager.GetResourceDisplayName(GetType(BacnetIPSunblindOutputResource)), 16)
@@ -443,7 +443,7 @@ Namespace Configuration.IP
                 output.ProgrammerName.Value = input.Name
                 output.ConfigureProperties(input)
                 output.Save()
-                ResourceManager.AddRelation(Me, output, ResourceRelationshipType.SourceCreatedDestination)
+                ResourceManager.AddRelation(Me, output, ResourceRelationshipType.SingleOwnership)
                 index += 1
             Next
         End Sub

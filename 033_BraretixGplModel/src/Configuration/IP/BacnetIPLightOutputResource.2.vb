@@ -207,7 +207,7 @@ Namespace Configuration.IP
                 Me.CovPeriod.AddAttribute(New System.ComponentModel.BrowsableAttribute(True), True)
                 'Cov increment (aka manual dimming) & object unit
                 'Special case, see [60206]
-                If (OutputType.Value = LightAndSunblindOutputType.Dimmable OrElse OutputType.Value = LightAndSunblindOutputType.PowerOnOff) Then
+                If (OutputType.Value = LightAndSunblindOutputType.LightDimming0_10V OrElse OutputType.Value = LightAndSunblindOutputType.LightDALI) Then
                     'So IP lighting resource is ANALOG object
                     Me.CovIncrement.AddAttribute(New System.ComponentModel.BrowsableAttribute(True), True)
                     ' Every non-OnOff type is an analog object (see ObjectType), but only Dimmable
@@ -263,7 +263,7 @@ Namespace Configuration.IP
             Dim outputType = Me.OutputType.Value
 
             'Analog or binary
-            If outputType <> LightAndSunblindOutputType.OnOff Then
+            If outputType <> LightAndSunblindOutputType.Light230V Then
                 'Check type
                 If Not TypeOf Me.AlarmProperty.Value Is BacnetIPAnalogAlarm Then
                     Me.AlarmProperty.Value = New BacnetIPAnalogAlarm
@@ -434,7 +434,7 @@ Namespace Configuration.IP
             Get
                 ' Only OnOff maps to a binary output. Dimmable, PowerOnOff and every other type
                 ' map to analog.
-                If OutputType.Value = LightAndSunblindOutputType.OnOff Then
+                If OutputType.Value = LightAndSunblindOutputType.Light230V Then
                     Return Braretix.Network.Data.Bacnet.ObjectType.BinaryOutput
                 Else
                     Return Braretix.Network.Data.Bacnet.ObjectType.AnalogOutput

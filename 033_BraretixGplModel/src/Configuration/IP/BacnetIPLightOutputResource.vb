@@ -51,9 +51,9 @@ Namespace Configuration.IP
 			' For OnOff outputs the default action is stored as text. "Active" in any case reads
 			' as 1 and any other text reads as 0. Units, COV increment and fade time are left
 			' untouched.
-			If Me.ObjectToRead.OutputType.Value = LightAndSunblindOutputType.OnOff AndAlso prop Is Me.ObjectToRead.DefaultAction Then
+			If Me.ObjectToRead.OutputType.Value = LightAndSunblindOutputType.Light230V AndAlso prop Is Me.ObjectToRead.DefaultAction Then
 				Me.ObjectToRead.DefaultAction.Value = CSng(String.Equals(node.InnerText, "Active", StringComparison.InvariantCultureIgnoreCase))
-			ElseIf Me.ObjectToRead.OutputType.Value = LightAndSunblindOutputType.OnOff AndAlso (prop Is Me.ObjectToRead.ObjectUnit OrElse prop Is Me.ObjectToRead.CovIncrement OrElse prop Is Me.ObjectToRead.FadeTime) Then
+			ElseIf Me.ObjectToRead.OutputType.Value = LightAndSunblindOutputType.Light230V AndAlso (prop Is Me.ObjectToRead.ObjectUnit OrElse prop Is Me.ObjectToRead.CovIncrement OrElse prop Is Me.ObjectToRead.FadeTime) Then
 				'Don't apply units. Do nothing
 			ElseIf Me.ObjectToRead.LightOutputInfo IsNot Nothing AndAlso TypeOf prop Is IPropertyWithUnits Then
 				' SingleOrDefault throws if two entries bind the same property name, ignoring
@@ -124,10 +124,10 @@ Namespace Configuration.IP
 
 			' Any nonzero default action is written as "Active", which the reader turns back into
 			' 1.
-			If Me.ObjectToWrite.OutputType.Value = LightAndSunblindOutputType.OnOff AndAlso prop Is Me.ObjectToWrite.DefaultAction Then
+			If Me.ObjectToWrite.OutputType.Value = LightAndSunblindOutputType.Light230V AndAlso prop Is Me.ObjectToWrite.DefaultAction Then
 				Dim defAction As String = If(Me.ObjectToWrite.DefaultAction.Value <> 0.0F, "Active", "Inactive")
 				XmlTools.WriteElementValueFromPath(node, "Configuration\RelinquishDefault", defAction)
-			ElseIf Me.ObjectToWrite.OutputType.Value = LightAndSunblindOutputType.OnOff AndAlso (prop Is Me.ObjectToWrite.ObjectUnit OrElse prop Is Me.ObjectToWrite.CovIncrement OrElse prop Is Me.ObjectToWrite.FadeTime) Then
+			ElseIf Me.ObjectToWrite.OutputType.Value = LightAndSunblindOutputType.Light230V AndAlso (prop Is Me.ObjectToWrite.ObjectUnit OrElse prop Is Me.ObjectToWrite.CovIncrement OrElse prop Is Me.ObjectToWrite.FadeTime) Then
 				'Don't apply units. Do nothing
 			ElseIf Me.ObjectToWrite.LightOutputInfo IsNot Nothing AndAlso TypeOf prop Is IPropertyWithUnits Then
 				Dim infoProp As LightAndSunblindPropertyInfo = Me.ObjectToWrite.LightOutputInfo.LightOutputProperties.SingleOrDefault(Function(p) p.BoundProperty.Equals(prop.Name, StringComparison.InvariantCultureIgnoreCase))

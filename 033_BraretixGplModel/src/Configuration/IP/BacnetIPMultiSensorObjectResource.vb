@@ -225,7 +225,7 @@ Namespace Configuration.IP
       ' A unit is only filled in when none is set, so a unit chosen earlier survives setup.
       If ObjectUnit.Value = EngineeringUnits.NoUnits Then
         If InputType.Value = IPMultiSensorInputType.SensorTemperature OrElse InputType.Value = IPMultiSensorInputType.RemoteTemperature Then
-          Dim units As EngineeringUnits = If(Project.MeasurementSystem = MeasurementSystem.SI, EngineeringUnits.DegreesCelsius, EngineeringUnits.DegreesFahrenheit)
+          Dim units As EngineeringUnits = If(Project.MeasurementSystem = MeasurementSystem.Metric, EngineeringUnits.DegreesCelsius, EngineeringUnits.DegreesFahrenheit)
           ObjectUnit.Value = units
           ObjectUnit.Save()
         End If
@@ -293,7 +293,7 @@ Namespace Configuration.IP
                 ' With no project the measurement system is unknown, so the temperature unit is
                 ' left as it was.
                 If Project IsNot Nothing Then
-                  ObjectUnit.Value = If(Project.MeasurementSystem = MeasurementSystem.SI, EngineeringUnits.DegreesCelsius, EngineeringUnits.DegreesFahrenheit)
+                  ObjectUnit.Value = If(Project.MeasurementSystem = MeasurementSystem.Metric, EngineeringUnits.DegreesCelsius, EngineeringUnits.DegreesFahrenheit)
                 End If
               Case IPMultiSensorInputType.SensorIlluminance
                 ObjectUnit.Value = EngineeringUnits.Lux
@@ -366,7 +366,7 @@ Namespace Configuration.IP
     Public Overrides Sub ChangeMeasurementSystem(ByVal newSystem As MeasurementSystem)
       MyBase.ChangeMeasurementSystem(newSystem)
       If InputType.Value = IPMultiSensorInputType.SensorTemperature OrElse InputType.Value = IPMultiSensorInputType.RemoteTemperature Then
-        ObjectUnit.Value = If(newSystem = MeasurementSystem.SI, EngineeringUnits.DegreesCelsius, EngineeringUnits.DegreesFahrenheit)
+        ObjectUnit.Value = If(newSystem = MeasurementSystem.Metric, EngineeringUnits.DegreesCelsius, EngineeringUnits.DegreesFahrenheit)
         ObjectUnit.Save()
       End If
     End Sub

@@ -163,10 +163,10 @@ Namespace Configuration.IP
                 ' which sets FromView on an enum format. A format of any other type is left
                 ' unchanged.
                 Case TypeOf ResourceFormat Is BooleanFormat
-                    DirectCast(ResourceFormat, BooleanFormat).LookupMethod = CustomEnumerations.EnumLookupMethod.UserDefined
+                    DirectCast(ResourceFormat, BooleanFormat).LookupMethod = CustomEnumerations.EnumLookupMethod.ByMemberNumber
 
                 Case TypeOf ResourceFormat Is EnumFormat
-                    DirectCast(ResourceFormat, EnumFormat).LookupMethod = CustomEnumerations.EnumLookupMethod.UserDefined
+                    DirectCast(ResourceFormat, EnumFormat).LookupMethod = CustomEnumerations.EnumLookupMethod.ByMemberNumber
             End Select
         End Sub
 

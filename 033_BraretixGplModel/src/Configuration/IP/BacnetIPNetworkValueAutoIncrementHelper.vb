@@ -80,7 +80,7 @@ Namespace Configuration.IP
       startIndex = SaturateIndex(startIndex, minIndex, maxIndex)
 
       ' RestoreIdentity keeps the clamped start index and does not search for a free slot.
-      If mode = AutoIncrementMode.RestoreIdentity Then
+      If mode = AutoIncrementMode.None Then
         Return startIndex
       End If
 
@@ -103,10 +103,10 @@ Namespace Configuration.IP
 
       Select Case mode
 
-        Case AutoIncrementMode.SameResourceNextSlot
+        Case AutoIncrementMode.ToNextSlot
           Return AutoIncrementToNextSlot(ObjectToIncrement.GetType(), newMinIndex, remoteDeviceObjectMinIndex, newMaxIndex)
 
-        Case AutoIncrementMode.NextDeviceOrNewObjectSameDevice
+        Case AutoIncrementMode.ToNextResource
           ' First a strict search without roll-over up to the caller's max; if nothing is free, it
           ' searches again within this device's block only.
           Try
@@ -118,7 +118,7 @@ Namespace Configuration.IP
 
           Return AutoIncrementToNextResource(Me.ObjectToIncrement.GetType(), newMinIndex, remoteDeviceObjectMinIndex, newMaxIndex, Nothing)
 
-        Case AutoIncrementMode.NextResource
+        Case AutoIncrementMode.ToNew
           Return AutoIncrementToNewResource(ObjectToIncrement.GetType(), newMinIndex, remoteDeviceObjectMinIndex, newMaxIndex)
 
         Case Else

@@ -647,7 +647,7 @@ Public Class BacnetIPNetworkValueResource
         If ResourceManager Is Nothing Then
             Return
         End If
-        Dim bindings As List(Of Mapping.ResourceRelationship) = ResourceManager.GetRelationsAsSource(Me, GetType(BacnetIPTrendLogResource))
+        Dim bindings As List(Of ResourceRelationship) = ResourceManager.GetRelationsAsSource(Me, GetType(BacnetIPTrendLogResource))
 
         For Each binding In bindings
             ' Only association relations to trend logs are renamed. Other relation types are left
@@ -858,7 +858,7 @@ Public Class BacnetIPNetworkValueResource
 
         ' With any device accepted, the update interval is shown read-only and is not operational.
         If UseAnyDevices.Value Then
-            UpdateInterval.AddAttribute(New OperationalAttribute(False, PropertyOperationState.AsReadOnly))
+            UpdateInterval.AddAttribute(New OperationalAttribute(False, PropertyOperationState.DisplayedReadOnly))
         Else
             UpdateInterval.RemoveAttribute(Of OperationalAttribute)()
         End If
@@ -912,7 +912,7 @@ Public Class BacnetIPNetworkValueResource
 
     Protected Sub AssignDeviceIDAttributes()
         If UseAnyDevices.Value Then
-            Target.Value.DeviceInstance.AddAttribute(New OperationalAttribute(False, PropertyOperationState.AsReadOnly))
+            Target.Value.DeviceInstance.AddAttribute(New OperationalAttribute(False, PropertyOperationState.DisplayedReadOnly))
         Else
             ' The device ID is editable only for remote access without a linked remote device.
             ' When a device is linked, UpdateDeviceInstance supplies the value.
@@ -984,7 +984,7 @@ Public Class BacnetIPNetworkValueResource
         If IsUsingRemoteDevice AndAlso (Direction And BacnetIPNetworkValueDirection.Read) = BacnetIPNetworkValueDirection.Read Then
             ' For remote reads, the read method can be changed only for PresentValue. Other
             ' properties show it read-only, fixed to Poll.
-            ReadMethod.AddAttribute(New OperationalAttribute(Target.Value.PropertyIdentifier.Value = Braretix.Network.Data.Bacnet.PropertyIdentifier.PresentValue, PropertyOperationState.AsReadOnly))
+            ReadMethod.AddAttribute(New OperationalAttribute(Target.Value.PropertyIdentifier.Value = Braretix.Network.Data.Bacnet.PropertyIdentifier.PresentValue, PropertyOperationState.DisplayedReadOnly))
         Else
             ReadMethod.AddAttribute(New OperationalAttribute(False))
         End If
@@ -997,7 +997,7 @@ Public Class BacnetIPNetworkValueResource
             If Target.Value.PropertyIdentifier.Value = Braretix.Network.Data.Bacnet.PropertyIdentifier.PresentValue Then
                 CovSubscriptionTime.RemoveAttribute(Of OperationalAttribute)()
             Else
-                CovSubscriptionTime.AddAttribute(New OperationalAttribute(False, PropertyOperationState.AsReadOnly))
+                CovSubscriptionTime.AddAttribute(New OperationalAttribute(False, PropertyOperationState.DisplayedReadOnly))
             End If
         Else
             CovSubscriptionTime.AddAttribute(New OperationalAttribute(False))
@@ -1009,7 +1009,7 @@ Public Class BacnetIPNetworkValueResource
             If Target.Value.PropertyIdentifier.Value = Braretix.Network.Data.Bacnet.PropertyIdentifier.PresentValue Then
                 ConfirmedCov.RemoveAttribute(Of OperationalAttribute)()
             Else
-                ConfirmedCov.AddAttribute(New OperationalAttribute(False, PropertyOperationState.AsReadOnly))
+                ConfirmedCov.AddAttribute(New OperationalAttribute(False, PropertyOperationState.DisplayedReadOnly))
             End If
         Else
             ConfirmedCov.AddAttribute(New OperationalAttribute(False))
@@ -1233,7 +1233,7 @@ Public Class BacnetIPNetworkValueResource
 #Region "Trend Log"
 
     Private Sub UpdateResourcesIndex()
-        Dim relationList As List(Of Mapping.ResourceRelationship) = ResourceManager.GetRelationsAsSource(Me, GetType(BacnetIPTrendLogResource))
+        Dim relationList As List(Of ResourceRelationship) = ResourceManager.GetRelationsAsSource(Me, GetType(BacnetIPTrendLogResource))
 
         For Each relationInfo In relationList
             UpdateAssociatedObjectResourceIndex(CType(relationInfo.ToResource, BacnetIPTrendLogResource))
@@ -1496,7 +1496,7 @@ Public Class BacnetIPNetworkValueResource
             Case Network.Data.Bacnet.ObjectType.AnalogValue, Network.Data.Bacnet.ObjectType.BinaryValue, Network.Data.Bacnet.ObjectType.MultiStateValue
                 ' For value objects, FromDescription assumes a priority table exists. Any other
                 ' method asks the remote device.
-                If method = BacnetObjectPriorityTableCheckMethod.FromDescription Then
+                If method = BacnetObjectPriorityTableCheckMethod.CheckObjectType Then
                     Return True
                 End If
                 Return CheckPriorityTableFromNetwork()

@@ -97,7 +97,7 @@ Namespace Configuration.IP
 
       If remoteDeviceResource IsNot Nothing AndAlso projectNetworkValueResource IsNot Nothing Then
         ' Makes the remote device the owner of the network value.
-        Project.ResourceManager.AddRelation(remoteDeviceResource, projectNetworkValueResource, ResourceRelationshipType.Owns)
+        Project.ResourceManager.AddRelation(remoteDeviceResource, projectNetworkValueResource, ResourceRelationshipType.SingleOwnership)
       End If
 
       If projectNetworkValueResource IsNot Nothing Then

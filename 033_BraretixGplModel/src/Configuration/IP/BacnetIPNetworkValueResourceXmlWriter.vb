@@ -67,7 +67,7 @@ Public Class BacnetIPNetworkValueResourceXmlWriter
 
         ' DE-4617- Write sub tag that refers to the broadcast of BOs with PV for object identifier for BACnet broadcast management.
         ' -> Only for Targets => Any Devices => "Receive Broadcast" Input Values
-        If ObjectToWrite.UseAnyDevices.Value AndAlso ObjectToWrite.Operation.Value = BacnetIPNetworkValueOperation.Target AndAlso
+        If ObjectToWrite.UseAnyDevices.Value AndAlso ObjectToWrite.Operation.Value = BacnetIPNetworkValueOperation.ReadRemoteProperty AndAlso
            ObjectToWrite.ReadMethod.Value = BacnetIPNetworkValueReadMethod.ReceiveBroadcast Then
             ' Searches one element level below node; when no Target/DeviceIdentifier is found,
             ' nothing is written.

@@ -235,7 +235,7 @@ Namespace Configuration.IP
             ' While resources are renumbering, every change event is ignored, including the base
             ' handler. This keeps renames and trend log add/remove from running in the middle of a
             ' renumber.
-            If (ResourceRenumberStatus <> ResourceRenumberStatus.Renumbering) Then
+            If (ResourceRenumberStatus <> ResourceRenumberStatus.IntermediateStep) Then
                 ' Select Case True runs only the first matching branch, so one event updates the
                 ' name, the trend log or the description, never more than one.
                 Select Case True
@@ -250,7 +250,7 @@ Namespace Configuration.IP
                             Dim traceLogs =
                                 ResourceManager.GetRelationsAsSource(Me, GetType(BacnetIPTrendLogResource))
                             For Each relation In traceLogs
-                                If (relation.Type = ResourceRelationshipType.ParentChild) Then
+                                If (relation.Type = ResourceRelationshipType.SingleOwnership) Then
                                     Dim trendLog = DirectCast(relation.ToResource, BacnetIPTrendLogResource)
                                     Dim oldName = CStr(e.OldValue)
                                     ' Only trend logs whose name begins with the old name are

@@ -178,8 +178,8 @@ Namespace Configuration.IP
 
             ' Keys must match the strings the typed getters index with.
             Properties.Add(New GenericProperty(Of BacnetIPNetworkValueBroadcastMode)(Me, "BroadcastMode"))
-            Properties.Add(New PropertyWithUnits(Of Integer)(Me, "CovMinSendTime", UnitsManager.GetUnit(EngineeringUnits.DelayTimeSeconds)))
-            Properties.Add(New PropertyWithUnits(Of Integer)(Me, "CovPeriod", UnitsManager.GetUnit(EngineeringUnits.DelayTimeSeconds)))
+            Properties.Add(New PropertyWithUnits(Of Integer)(Me, "CovMinSendTime", UnitsManager.GetUnit(EngineeringUnits.Seconds)))
+            Properties.Add(New PropertyWithUnits(Of Integer)(Me, "CovPeriod", UnitsManager.GetUnit(EngineeringUnits.Seconds)))
             Properties.Add(New GenericProperty(Of Boolean)(Me, "ControllerSpecific"))
             Properties.Add(New GenericProperty(Of Boolean)(Me, "Persist16", False))
 

@@ -181,7 +181,7 @@ Namespace Configuration.IP
                     If Not Me.ResourceManager Is Nothing Then
                         ' Renames are passed on to the values this resource contains.
                         For Each relation In Me.ResourceManager.GetRelationsAsSource(Me, GetType(BacnetIPPidAnalogValueResource))
-                            If relation.Type = ResourceRelationshipType.Containment Then
+                            If relation.Type = ResourceRelationshipType.SingleOwnership Then
                                 Dim input = CType(relation.ToResource, BacnetIPPidAnalogValueResource)
                                 Dim prefix As String = CStr(e.OldValue)
 

@@ -354,21 +354,21 @@ Public Class BacnetIPPidResource
             resource.Save()
             ' AddRelation triggers NotifyRelationAdded, which computes the index from ValueType.
             ' ValueType is therefore set before the relation is added.
-            ResourceManager.AddRelation(Me, resource, ResourceRelationshipType.SubResource)
+            ResourceManager.AddRelation(Me, resource, ResourceRelationshipType.SingleOwnership)
 
             resource = DirectCast(ResourceManager.CreateInactiveResource(GetType(BacnetIPPidAnalogValueResource), SetpointResourceIndex), BacnetIPPidAnalogValueResource)
             resource.ObjectName.Value = Me.ObjectName.Value & " Setpoint"
             resource.ObjectUnit.Value = InputUnit.Value
             resource.ValueType.Value = IPPidLoopObjectValueType.Setpoint
             resource.Save()
-            ResourceManager.AddRelation(Me, resource, ResourceRelationshipType.SubResource)
+            ResourceManager.AddRelation(Me, resource, ResourceRelationshipType.SingleOwnership)
 
             resource = DirectCast(ResourceManager.CreateInactiveResource(GetType(BacnetIPPidAnalogValueResource), OutputResourceIndex), BacnetIPPidAnalogValueResource)
             resource.ObjectName.Value = Me.ObjectName.Value & " Output"
             resource.ObjectUnit.Value = ObjectUnit.Value
             resource.ValueType.Value = IPPidLoopObjectValueType.Output
             resource.Save()
-            ResourceManager.AddRelation(Me, resource, ResourceRelationshipType.SubResource)
+            ResourceManager.AddRelation(Me, resource, ResourceRelationshipType.SingleOwnership)
         End If
     End Sub
 
@@ -394,8 +394,8 @@ Public Class BacnetIPPidResource
 
         Properties.Add(New GenericProperty(Of BacnetIPNetworkValueBroadcastMode)(Me, "BroadcastMode"))
         ' The COV send times are fixed in seconds.
-        Properties.Add(New PropertyWithUnits(Of Integer)(Me, "CovMinSendTime", UnitsManager.GetUnit(EngineeringUnits.UnitsSeconds)))
-        Properties.Add(New PropertyWithUnits(Of Integer)(Me, "CovPeriod", UnitsManager.GetUnit(EngineeringUnits.UnitsSeconds)))
+        Properties.Add(New PropertyWithUnits(Of Integer)(Me, "CovMinSendTime", UnitsManager.GetUnit(EngineeringUnits.Seconds)))
+        Properties.Add(New PropertyWithUnits(Of Integer)(Me, "CovPeriod", UnitsManager.GetUnit(EngineeringUnits.Seconds)))
         Properties.Add(New PropertyWithUnits(Of Single)(Me, "CovIncrement"))
 
         Properties.Add(New GenericProperty(Of EngineeringUnits)(Me, "ObjectUnit"))
@@ -404,12 +404,12 @@ Public Class BacnetIPPidResource
         ' ProportionalBand, DeadBand and CovIncrement start without units. They get base units
         ' from InputUnit when that property changes.
         Properties.Add(New PropertyWithUnits(Of Single)(Me, "ProportionalBand"))
-        Properties.Add(New PropertyWithUnits(Of Single)(Me, "IntegralTime", EngineeringUnits.UnitsSeconds))
-        Properties.Add(New PropertyWithUnits(Of Single)(Me, "DerivativeTime", EngineeringUnits.UnitsSeconds))
+        Properties.Add(New PropertyWithUnits(Of Single)(Me, "IntegralTime", EngineeringUnits.Seconds))
+        Properties.Add(New PropertyWithUnits(Of Single)(Me, "DerivativeTime", EngineeringUnits.Seconds))
         Properties.Add(New PropertyWithUnits(Of Single)(Me, "DeadBand"))
-        Properties.Add(New PropertyWithUnits(Of Single)(Me, "Bias", EngineeringUnits.UnitsPercent))
-        Properties.Add(New PropertyWithUnits(Of Integer)(Me, "RampTime", EngineeringUnits.UnitsSeconds))
-        Properties.Add(New PropertyWithUnits(Of Integer)(Me, "SaturationTime", EngineeringUnits.UnitsSeconds))
+        Properties.Add(New PropertyWithUnits(Of Single)(Me, "Bias", EngineeringUnits.Percent))
+        Properties.Add(New PropertyWithUnits(Of Integer)(Me, "RampTime", EngineeringUnits.Seconds))
+        Properties.Add(New PropertyWithUnits(Of Integer)(Me, "SaturationTime", EngineeringUnits.Seconds))
 
         Properties.Add(New GenericProperty(Of Boolean)(Me, "ReverseAction"))
         Properties.Add(New GenericProperty(Of Boolean)(Me, "SaturationLowLimitEnabled"))
@@ -480,7 +480,7 @@ Public Class BacnetIPPidResource
             If ResourceManager IsNot Nothing Then
                 Dim relations As List(Of ResourceRelationship) = ResourceManager.GetRelationsAsSource(Me, GetType(BacnetIPPidAnalogValueResource))
                 For Each relation As ResourceRelationship In relations
-                    If relation.Type = ResourceRelationshipType.SubResource Then
+                    If relation.Type = ResourceRelationshipType.SingleOwnership Then
                         Dim resource As BacnetIPPidAnalogValueResource = DirectCast(relation.ToResource, BacnetIPPidAnalogValueResource)
                         Dim oldName As String = CStr(e.OldValue)
                         ' Only the old-name prefix is replaced and the suffix is kept. For

@@ -145,8 +145,8 @@ Namespace Configuration.IP
             AddProperty(New GenericProperty(Of NetworkMode)(Me, "DiscoveryNetworkMode"))
             AddProperty(New GenericProperty(Of Integer)(Me, "NetworkAddress"))
 
-            AddProperty(New PropertyWithUnits(Of Integer)(Me, "Timeout", EngineeringUnits.BACnetUnitsenumeratedMilliseconds))
-            Timeout.Units = UnitsManager.GetUnit(EngineeringUnits.BACnetUnitsenumeratedMilliseconds)
+            AddProperty(New PropertyWithUnits(Of Integer)(Me, "Timeout", EngineeringUnits.Milliseconds))
+            Timeout.Units = UnitsManager.GetUnit(EngineeringUnits.Milliseconds)
             ' Frozen units keep the value in milliseconds, matching the declared range and
             ' default.
             Timeout.FreezeUnits = True

@@ -228,7 +228,7 @@ Namespace Configuration.IP
             Dim ipAddressValue As IPAddress = Nothing
             Dim parsedPort As Integer
 
-            If IPAddress.TryParse(IpAddress.Value, ipAddressValue) AndAlso
+            If Net.IPAddress.TryParse(IpAddress.Value, ipAddressValue) AndAlso
                Integer.TryParse(IpPort.Value, parsedPort) Then
                 Return $"{ipAddressValue}:{parsedPort}"
             End If

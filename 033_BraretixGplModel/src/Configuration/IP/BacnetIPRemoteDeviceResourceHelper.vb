@@ -95,7 +95,7 @@ Public Class BacnetIPRemoteDeviceResourceHelper
                 Dim newRemoteObjectResIndex As Integer = BacnetIPRemoteDeviceResourceHelper.ComputeRemoteObjectResourceStartIndex(newRdResource.Index) + remoteObjectResRelativeIndex
 
                 Dim newRemoteObjectRes As BacnetIPNetworkValueResource = DirectCast(rdResourceManager.CreateNextResource(GetType(BacnetIPNetworkValueResource), Nothing, String.Empty, True, 0, newRemoteObjectResIndex), BacnetIPNetworkValueResource)
-                rdResourceManager.AddRelation(newRdResource, newRemoteObjectRes, ResourceRelationshipType.ResourceOwnership)
+                rdResourceManager.AddRelation(newRdResource, newRemoteObjectRes, ResourceRelationshipType.SingleOwnership)
 
                 newRemoteObjectRes.CopyFrom(remoteObjectRes)
                 newRemoteObjectRes.Save()
@@ -161,7 +161,7 @@ Public Class BacnetIPRemoteDeviceResourceHelper
                     End If
 
                     ' Add the relation with the device
-                    deviceResource.ResourceManager.AddRelation(deviceResource, remoteObjectResource, ResourceRelationshipType.ResourceOwnership)
+                    deviceResource.ResourceManager.AddRelation(deviceResource, remoteObjectResource, ResourceRelationshipType.SingleOwnership)
 
                     ' An embedded trend log is kept only when the template carries its data.
                     ' Otherwise the flag is cleared.

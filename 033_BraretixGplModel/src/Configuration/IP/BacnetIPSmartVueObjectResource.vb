@@ -133,7 +133,7 @@ Namespace Configuration.IP
                 ' Only Occupancy maps to a binary input; every other input type is an analog
                 ' input.
                 Select Case InputType.Value
-                    Case SmartVueInputType.Occupancy
+                    Case SmartVueInputType.Motion
                         Return ObjectType.BinaryInput
                 End Select
                 Return ObjectType.AnalogInput
@@ -428,7 +428,7 @@ Namespace Configuration.IP
                                 ObjectUnit.Value = If(Project.MeasurementSystem = MeasurementSystem.Metric, EngineeringUnits.DegreesCelsius, EngineeringUnits.DegreesFahrenheit)
                             End If
                             DefaultValue.RemoveAttribute(Of CustomEnumProviderAttribute)()
-                        Case SmartVueInputType.RelativeHumidity
+                        Case SmartVueInputType.Humidity
                             ObjectUnit.Value = EngineeringUnits.PercentRelativeHumidity
                             DefaultValue.RemoveAttribute(Of CustomEnumProviderAttribute)()
                         Case SmartVueInputType.CO2
@@ -436,7 +436,7 @@ Namespace Configuration.IP
                             DefaultValue.RemoveAttribute(Of CustomEnumProviderAttribute)()
                         ' Occupancy is on/off: it has no units, uses a boolean format and needs a
                         ' binary alarm in place of an analog one.
-                        Case SmartVueInputType.Occupancy
+                        Case SmartVueInputType.Motion
                             ObjectUnit.Value = EngineeringUnits.NoUnits
                             ' Lets the default value be picked from the binary state names built
                             ' in OnQueryDefaultValueMembers.
@@ -451,8 +451,8 @@ Namespace Configuration.IP
 
                     ' COV increment and units apply only to analog inputs, so both are marked
                     ' non-operational for Occupancy.
-                    CovIncrement.AddAttribute(New OperationalAttribute(Me.InputType.Value <> SmartVueInputType.Occupancy))
-                    ObjectUnit.AddAttribute(New OperationalAttribute(Me.InputType.Value <> SmartVueInputType.Occupancy))
+                    CovIncrement.AddAttribute(New OperationalAttribute(Me.InputType.Value <> SmartVueInputType.Motion))
+                    ObjectUnit.AddAttribute(New OperationalAttribute(Me.InputType.Value <> SmartVueInputType.Motion))
 
                 Case e.RootEvent.Property Is ObjectUnit
 

@@ -245,11 +245,11 @@ Namespace Configuration.IP
 			'check if the object unit property is the default one
 			If Me.ObjectUnit.Value = EngineeringUnits.NoUnits Then
 				Select Case Me.OutputObjectType.Value
-					Case BacnetIPSunblindOutputObjectType.Up_Down
+					Case BacnetIPSunblindOutputObjectType.Translation
 						Me.ObjectUnit.Value = EngineeringUnits.Percent
 
 					Case BacnetIPSunblindOutputObjectType.Rotation
-						Me.ObjectUnit.Value = EngineeringUnits.Degrees
+						Me.ObjectUnit.Value = EngineeringUnits.DegreesAngular
 				End Select
 
                 ' Save runs even when no case matched.
@@ -379,11 +379,11 @@ Namespace Configuration.IP
         ''' </summary>
         Protected Overridable Sub OnOutputObjectTypePropertyChanged()
             Select Me.OutputObjectType.Value
-                Case BacnetIPSunblindOutputObjectType.Up_Down
+                Case BacnetIPSunblindOutputObjectType.Translation
                     Me.ObjectUnit.Value = EngineeringUnits.Percent
 
                 Case BacnetIPSunblindOutputObjectType.Rotation
-                    Me.ObjectUnit.Value = EngineeringUnits.Degrees
+                    Me.ObjectUnit.Value = EngineeringUnits.DegreesAngular
             End Select
 
         End Sub

@@ -270,7 +270,7 @@ Namespace Configuration.IP
       ''' </summary>
       Public ReadOnly Property IsOutputTypeSMI As Boolean
          Get
-            Return OutputType.Value = LightAndSunblindOutputType.SerialModbusMasterIntensityOnOff OrElse OutputType.Value = LightAndSunblindOutputType.SerialModbusMasterRotationTranslation
+            Return OutputType.Value = LightAndSunblindOutputType.SunblindSMI230V OrElse OutputType.Value = LightAndSunblindOutputType.SunblindSMI12_24V
          End Get
       End Property
 
@@ -425,7 +425,7 @@ Namespace Configuration.IP
 
             ' The relation is what the loop above searches. Without it, the next call would create
             ' a second sub-object of the same type.
-            Me.ResourceManager.AddRelation(Me, newResource, ResourceRelationshipType.Associated)
+            Me.ResourceManager.AddRelation(Me, newResource, ResourceRelationshipType.SingleOwnership)
             newResource.Save()
 
             Return newResource

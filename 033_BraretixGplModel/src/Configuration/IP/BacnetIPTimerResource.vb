@@ -210,7 +210,7 @@ Namespace Configuration.IP
             Dim persistentRes = Me.ResourceManager.CreateNextResource(GetType(PersistentValueResource), Nothing)
             ' The timer is the source of the relation, which is how GetPersistentResource finds it
             ' again.
-            Me.ResourceManager.AddRelation(Me, persistentRes, ResourceRelationshipType.Auto)
+            Me.ResourceManager.AddRelation(Me, persistentRes, ResourceRelationshipType.SingleOwnership)
             Return DirectCast(persistentRes, PersistentValueResource)
         End Function
 

@@ -784,7 +784,7 @@ Namespace Configuration.IP
 
             ' Only the first AssociatedProperty relation is used. Nothing is returned when the
             ' resource has no manager or no such relation.
-            Dim existingAssociationRelation As ResourceRelationship = allrelations.Find(Function(r As ResourceRelationship) r.Type = ResourceRelationshipType.AssociatedProperty)
+            Dim existingAssociationRelation As ResourceRelationship = allrelations.Find(Function(r As ResourceRelationship) r.Type = ResourceRelationshipType.SingleOwnership)
             If existingAssociationRelation Is Nothing Then
                 Return Nothing
             End If
@@ -801,7 +801,7 @@ Namespace Configuration.IP
             ' Adding the relation triggers NotifyRelationAdded, which renames the trend log
             ' through GetTrendLogName. Outside deserialization, that name replaces the one set
             ' just above.
-            resource.ResourceManager.AddRelation(resource, trendlog, ResourceRelationshipType.AssociatedProperty)
+            resource.ResourceManager.AddRelation(resource, trendlog, ResourceRelationshipType.SingleOwnership)
             Return trendlog
         End Function
 
@@ -811,7 +811,7 @@ Namespace Configuration.IP
             End If
 
             Dim AllRelations As List(Of ResourceRelationship) = ResourceManager.GetRelationsAsTarget(Me, GetType(IPResource))
-            Dim ExistingAssociationRelation As ResourceRelationship = AllRelations.Find(Function(r As ResourceRelationship) r.Type = ResourceRelationshipType.AssociatedProperty)
+            Dim ExistingAssociationRelation As ResourceRelationship = AllRelations.Find(Function(r As ResourceRelationship) r.Type = ResourceRelationshipType.SingleOwnership)
 
             ' Returns Nothing when no AssociatedProperty relation points at this trend log.
             Return CType(ExistingAssociationRelation?.FromResource, IPResource)
@@ -827,7 +827,7 @@ Namespace Configuration.IP
             End If
 
             Dim AllRelations As List(Of ResourceRelationship) = resource.ResourceManager.GetRelationsAsSource(resource, GetType(BacnetIPTrendLogResource))
-            Dim ExistingAssociationRelation As ResourceRelationship = AllRelations.Find(Function(r As ResourceRelationship) r.Type = ResourceRelationshipType.AssociatedProperty)
+            Dim ExistingAssociationRelation As ResourceRelationship = AllRelations.Find(Function(r As ResourceRelationship) r.Type = ResourceRelationshipType.SingleOwnership)
             Dim trendlog As BacnetIPTrendLogResource = CType(ExistingAssociationRelation?.ToResource, BacnetIPTrendLogResource)
 
             ' An owner's description is pushed only to trend logs that have synchronization turned

@@ -46,7 +46,7 @@ Namespace Configuration.IP
                 ' second time.
                 Case prop Is Me.ObjectToWrite.LogInterval
                     Select Case Me.ObjectToWrite.LoggingType.Value
-                        Case BacnetIPTrendLoggingType.Polling
+                        Case BacnetIPTrendLoggingType.Polled
                             ' Scaled to hundredths to match the reader, so 15 is written as
                             ' "1500". Non-polling types write 0, which the reader ignores, so the
                             ' stored interval survives a round trip.

@@ -282,7 +282,7 @@ Namespace Configuration.IP
             End If
 
             Dim position = CType(ResourceManager.CreateNextResource(GetType(BacnetIPVavActuatorPositionResource), Nothing, String.Empty, False), BacnetIPVavActuatorPositionResource)
-            ResourceManager.AddRelation(Me, position, ResourceRelationshipType.IsParentOfShadowCopy)
+            ResourceManager.AddRelation(Me, position, ResourceRelationshipType.SingleOwnership)
         End Sub
 
         ''' <summary>

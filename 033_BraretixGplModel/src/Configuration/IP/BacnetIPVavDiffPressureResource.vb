@@ -305,10 +305,10 @@ Namespace Configuration.IP
                 CovIncrement.FastSetValue(1)
                 ' The default increment is 1 Pa. It is converted only if the unit change below
                 ' reaches UpdateCovIncrementUnit and the conditions there hold.
-                CovIncrement.SetBaseUnits(UnitsManager.GetUnit(EngineeringUnits.Pa))
+                CovIncrement.SetBaseUnits(UnitsManager.GetUnit(EngineeringUnits.Pascals))
                 CovIncrement.Save()
                 If Project.MeasurementSystem = MeasurementSystem.Metric Then
-                    ObjectUnit.Value = EngineeringUnits.Pa
+                    ObjectUnit.Value = EngineeringUnits.Pascals
                 Else
                     ObjectUnit.Value = EngineeringUnits.InchesOfWater
                 End If
@@ -387,7 +387,7 @@ Namespace Configuration.IP
             ' chosen earlier is replaced by Pa or inches of water.
             If CovIncrement.Units IsNot Nothing AndAlso CovIncrement.Units.Group.Name = "Pressure" Then
                 If Project.MeasurementSystem = MeasurementSystem.Metric Then
-                    ObjectUnit.Value = EngineeringUnits.Pa
+                    ObjectUnit.Value = EngineeringUnits.Pascals
                 Else
                     ObjectUnit.Value = EngineeringUnits.InchesOfWater
                 End If
