@@ -449,7 +449,7 @@ Namespace Configuration.IP
         Protected Overrides Sub InternalSave()
             MyBase.InternalSave()
             'Object present
-            If ObjectType = Bacnet.ObjectType.BinaryOutput Then
+            If ObjectType = Network.Data.Bacnet.ObjectType.BinaryOutput Then
                 ' The binary format depends only on the object type. The unit is ignored for OnOff
                 ' outputs.
                 Me.ResourceFormat = New BooleanFormat("ON", "OFF")
