@@ -288,6 +288,8 @@ Namespace Platforms.Common.DeviceTemplates
     ResourceNumber = 2
     InstanceId = 3
     ObjectInstance = 4
+    ProgramInstance = 5
+    RootId = 6
   End Enum
 
   Public Interface ISupportsDeviceTemplate
