@@ -5,4 +5,6 @@ Public Enum MeasurementSystem
   ''' </summary>
   Metric = 0
   US = 1
+  ''' <summary> No system known, as for a block outside a project. </summary>
+  Unknown = -1
 End Enum

@@ -13,4 +13,7 @@ Public Enum ProjectResolutionMode
    ImplictResolution
 
    ExplictResolution
+
+   ''' <summary> Id of the root project, as written in the program code file path. </summary>
+   Root
 End Enum

@@ -18,5 +18,10 @@ namespace Braretix.Network.Data.Rest.Services
         IRestResponse SendRequest(object resourceRequest);
 
         void NotifyConnectionStateChanged(ConnectionStateChangedEventArgs e);
+
+        /// <summary>
+        /// Handler given the replies that are not a success; null keeps the service's own check.
+        /// </summary>
+        IRestRequestErrorHandler RequestErrorHandler { get; set; }
     }
 }

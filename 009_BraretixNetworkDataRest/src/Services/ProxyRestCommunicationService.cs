@@ -68,6 +68,15 @@ namespace Braretix.Network.Data.Rest.Services
         public bool IsEnabledForCommunication => true;
 
         /// <summary>
+        /// The host's connection sends this device's requests, so its handler is the one used.
+        /// </summary>
+        public IRestRequestErrorHandler RequestErrorHandler
+        {
+            get { return this.Owner.GetRoot().GetService<RestCommunicationService>().RequestErrorHandler; }
+            set { this.Owner.GetRoot().GetService<RestCommunicationService>().RequestErrorHandler = value; }
+        }
+
+        /// <summary>
         /// Gets a text supposed to display the type of connection and target that is managed by this service, for display purposes.
         /// </summary>
         public string ConnectionDisplayName

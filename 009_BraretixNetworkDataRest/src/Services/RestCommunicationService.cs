@@ -228,6 +228,12 @@ namespace Braretix.Network.Data.Rest.Services
 			if (response.StatusCode >= HttpStatusCode.OK && response.StatusCode < HttpStatusCode.MultipleChoices)
 				return;
 
+			if (RequestErrorHandler != null)
+			{
+				RequestErrorHandler.HandleRequestError(new RestRequestError(m_Client, request, response.Request, response));
+				return;
+			}
+
 			// Retrieve authorized error codes attributes.
 			var attributes = request.GetType().GetCustomAttributes(typeof(SupportedHttpStatusCodeAttribute), true);
 			bool statusCodeSupported = attributes.OfType<SupportedHttpStatusCodeAttribute>().Any(attr => attr.StatusCode == response.StatusCode);
@@ -455,6 +461,8 @@ namespace Braretix.Network.Data.Rest.Services
 		#endregion
 
 		#region IRestCommunicationService Interface
+
+		public IRestRequestErrorHandler RequestErrorHandler { get; set; }
 
 		public INetworkObject Owner
 		{

@@ -151,6 +151,13 @@ Namespace Compilation
         Public MustOverride Sub AddError(ByVal block As Block, ByVal link As Link, ByVal port As IPort, ByVal document As IDrawingDocument, ByVal message As String, ByVal severity As ErrorSeverity)
 
         ''' <summary>
+        ''' Adds an error of Critical severity to the list.
+        ''' </summary>
+        Public Sub AddError(ByVal block As Block, ByVal link As Link, ByVal port As IPort, ByVal document As IDrawingDocument, ByVal message As String)
+            AddError(block, link, port, document, message, ErrorSeverity.Critical)
+        End Sub
+
+        ''' <summary>
         ''' Sets the compiled code's RAM usage.
         ''' </summary>
         ''' <value></value>

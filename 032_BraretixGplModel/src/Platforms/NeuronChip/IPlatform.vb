@@ -285,6 +285,11 @@ Namespace Platforms.Common.DeviceTemplates
 
   Public Enum DeviceFileComponentFormatParameter
     Index = 1
+    ResourceNumber = 2
+    InstanceId = 3
+    ObjectInstance = 4
+    ProgramInstance = 5
+    RootId = 6
   End Enum
 
   Public Interface ISupportsDeviceTemplate

@@ -333,7 +333,7 @@ Namespace Compilation.IP
     Protected Overrides Sub GenerateRestartInstruction(intoOutput As StackBasedOutput)
       'Make sure there is something in the program
       If intoOutput.FirstCodeInstruction Is Nothing Then
-        intoOutput.AddCodeInstruction(CreateInstruction(InstructionCode.NOP, "Nothing to do, so place a NOP to allow the restart instruction to jump somewhere."))
+        intoOutput.AddCodeInstruction(CreateInstruction(InstructionCode.NoOperation, "Nothing to do, so place a NOP to allow the restart instruction to jump somewhere."))
       End If
 
       'Use a BAS instruction to branch back to the beginning of the file.

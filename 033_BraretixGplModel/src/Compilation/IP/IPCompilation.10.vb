@@ -19,7 +19,7 @@ Partial Public Class IPCompilation
         If Not VerifyResourceIndex(compiler, DirectCast(node.Block, ILimitedResource)) Then
             Return
         End If
-        If generationMode = InstructionGenerationMode.ClientInput Then
+        If generationMode = InstructionGenerationMode.WriteValue Then
             If block.Persist Then
                 ' Copy the value before persisting it. WritePersistentData uses up the copy, and
                 ' the original stays on the stack for the PopDevice write below.
@@ -68,7 +68,7 @@ Partial Public Class IPCompilation
                         ' The branch refers to pushInstruction by object before that instruction
                         ' is added. pushInstruction must therefore be added later in this
                         ' sequence, or the jump has no target.
-                        Dim branch As IPInstruction = m_Compiler.CreateBranchInstruction(InstructionCode.BranchFalse, "If the reset flag is not set, skip the next instructions.", pushInstruction)
+                        Dim branch As IPInstruction = m_Compiler.CreateBranchInstruction(InstructionCode.BranchZero, "If the reset flag is not set, skip the next instructions.", pushInstruction)
                         Dim dropInstruction As New IPInstruction(IPInstructionCode.Drop, "Drop the value that is currently on TOS.", New InstructionParameter() {m_Compiler.CreateStackPointerParameter(0)})
                         Dim resetValue As New IPInstruction(IPInstructionCode.PushData, "Push 0 to reset the value", New InstructionParameter() {m_Compiler.CreateDataParameter(0)})
                         Dim push As New IPInstruction(IPInstructionCode.Push, "Copy TOS for writing the internal variable.", New InstructionParameter() {m_Compiler.CreateStackPointerParameter(0)})
@@ -97,7 +97,7 @@ Partial Public Class IPCompilation
     ''' Only OutputRequest produces code. In any other mode this method emits nothing.
     ''' </summary>
     Protected Overridable Sub GenerateGenericValueReader(ByVal compiler As StackBasedCodeCompiler, ByVal node As CompilationNode, ByVal generationMode As InstructionGenerationMode, ByVal port As IPort)
-        If generationMode <> InstructionGenerationMode.OutputRequest Then
+        If generationMode <> InstructionGenerationMode.ReadValue Then
             Return
         End If
 
@@ -113,7 +113,7 @@ Partial Public Class IPCompilation
     ''' </summary>
     Protected Overridable Sub GenerateGenericValueWriter(ByVal compiler As StackBasedCodeCompiler, ByVal node As CompilationNode, ByVal generationMode As InstructionGenerationMode, ByVal port As IPort)
 
-        If generationMode <> InstructionGenerationMode.ClientInput Then
+        If generationMode <> InstructionGenerationMode.WriteValue Then
             Return
         End If
 
@@ -148,7 +148,7 @@ Partial Public Class IPCompilation
 
         ' In ClientInput mode, each port pops its value from the stack into a fixed device
         ' literal. A port that matches no case emits nothing.
-        If generationMode = InstructionGenerationMode.ClientInput Then
+        If generationMode = InstructionGenerationMode.WriteValue Then
             ' Write clear pulses.
             Select Case True
                 Case port Is block.ClrPulseInput

@@ -23,7 +23,7 @@ Namespace Compilation.IP
         Protected Overridable Sub GenerateGenericHardwareOutput(ByVal compiler As StackBasedCodeCompiler, ByVal node As CompilationNode, ByVal generationMode As InstructionGenerationMode, ByVal port As IPort)
             Dim hwOutput As GenericBacnetIPHardwareOutput = node.Block
             Select Case generationMode
-                Case Is = InstructionGenerationMode.Input
+                Case Is = InstructionGenerationMode.WriteValue
                     ' Select Case True with Is checks matches ports by reference, so a port must
                     ' be the block's own instance to match.
                     Select Case True
@@ -115,7 +115,7 @@ Namespace Compilation.IP
         Protected Overridable Sub GenerateGenericFloatingOutput(ByVal compiler As StackBasedCodeCompiler, ByVal node As CompilationNode, ByVal generationMode As InstructionGenerationMode, ByVal port As IPort)
             Dim hwOutput As GenericBacnetIPFloatingOutput = node.Block
             Select Case generationMode
-                Case Is = InstructionGenerationMode.Input
+                Case Is = InstructionGenerationMode.WriteValue
                     Select Case True
                         Case port Is hwOutput.PositionInput
                             ' The Position input and the Position output both use the
@@ -146,7 +146,7 @@ Namespace Compilation.IP
         Protected Overridable Sub GenerateGenericTimer(ByVal compiler As StackBasedCodeCompiler, ByVal node As CompilationNode, ByVal generationMode As InstructionGenerationMode, ByVal port As IPort)
             Dim timer As GenericBacnetIPTimer = node.Block
             Select Case generationMode
-                Case Is = InstructionGenerationMode.Input
+                Case Is = InstructionGenerationMode.WriteValue
                     Select Case True
                         ' InitValue emits no instruction of its own. The only thing it can produce
                         ' is a warning when Reset is not connected.
@@ -181,7 +181,7 @@ Namespace Compilation.IP
         Protected Overridable Sub GenerateGenericPidLoop(ByVal compiler As StackBasedCodeCompiler, ByVal node As CompilationNode, ByVal generationMode As InstructionGenerationMode, ByVal port As IPort)
             Dim pid As GenericBacnetIPPidLoop = node.Block
             Select Case generationMode
-                Case InstructionGenerationMode.Input
+                Case InstructionGenerationMode.WriteValue
                     Dim instruction As String = ""
                     ' AnalogValue marks "no register chosen". It is never one of the loop
                     ' registers assigned below, and it stops the write further down.
@@ -243,25 +243,25 @@ Namespace Compilation.IP
                         m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PopDevice, instruction, New LiteralParameter(registerValue, 2)))
                     End If
                 ' Only Output mode reads; any other mode emits nothing for the PID loop.
-                Case InstructionGenerationMode.Output
+                Case InstructionGenerationMode.ReadValue
                     Select Case True
                         Case port Is pid.OutputOutput
-                            m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the Manipulated Variable (output) value", New LiteralParameter(IPMemoryElement.LoopOutput, 2)))
+                            m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the Manipulated Variable (output) value", New LiteralParameter(IPMemoryElement.LoopManipulatedVariable, 2)))
                         Case port Is pid.SaturationStatusOutput
                             m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the Saturation Status", New LiteralParameter(IPMemoryElement.LoopSaturationStatus, 2)))
                         Case port Is pid.ReliabilityOutput
-                            m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the Reliability of the Pid Loop", New LiteralParameter(IPMemoryElement.LoopReliabiltiy, 2)))
+                            m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the Reliability of the Pid Loop", New LiteralParameter(IPMemoryElement.LoopReliability, 2)))
                         Case port Is pid.OutOfServiceOutput
                             ' The loop flags follow the same bit layout as the hardware output
                             ' StatusFlags: fault is bit 1, overridden is bit 2 and out of service
                             ' is bit 3. With flags 10 (binary 1010), 10 >> 3 = 1 and 1 And 1 = 1.
-                            m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the StatusFlags of the Pid Loop", New LiteralParameter(IPMemoryElement.LoopFlags, 2)))
+                            m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the StatusFlags of the Pid Loop", New LiteralParameter(IPMemoryElement.LoopFlag, 2)))
                             m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushData, "Push " & 3 & " to specify the number of bits to shift.", New IPDataParameter(3)))
                             m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.BitShiftRight, "Shift the flags to read the OutOfService"))
                             m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushData, "Push 1 to mask the bit.", New IPDataParameter(1)))
                             m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.BitwiseAnd, "Mask the bit."))
                         Case port Is pid.FaultOutput
-                            m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the StatusFlags of the Pid Loop", New LiteralParameter(IPMemoryElement.LoopFlags, 2)))
+                            m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the StatusFlags of the Pid Loop", New LiteralParameter(IPMemoryElement.LoopFlag, 2)))
                             m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushData, "Push " & 1 & " to specify the number of bits to shift.", New IPDataParameter(1)))
                             m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.BitShiftRight, "Shift the flags to read the Fault"))
                             m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushData, "Push 1 to mask the bit.", New IPDataParameter(1)))
@@ -269,7 +269,7 @@ Namespace Compilation.IP
                         Case port Is pid.OverriddenOutput
                             ' Overridden is bit 2. With flags 10 (binary 1010), 10 >> 2 = 2 and 2
                             ' And 1 = 0.
-                            m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the StatusFlags of the Pid Loop", New LiteralParameter(IPMemoryElement.LoopFlags, 2)))
+                            m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the StatusFlags of the Pid Loop", New LiteralParameter(IPMemoryElement.LoopFlag, 2)))
                             m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushData, "Push " & 2 & " to specify the number of bits to shift.", New IPDataParameter(2)))
                             m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.BitShiftRight, "Shift the flags to read the Overridden bit"))
                             m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushData, "Push 1 to mask the bit.", New IPDataParameter(1)))

@@ -26,7 +26,7 @@ Namespace Compilation.IP
             Dim instance As GenericBacnetIPAnalogValue = node.Block
             ' Only the Set mode writes. Every other generation mode is handled as a read.
             Select Case generationMode
-                Case InstructionGenerationMode.Set
+                Case InstructionGenerationMode.WriteValue
                     ' Ports are matched by reference with Is, and the first matching case wins. A
                     ' port that matches no case emits no instruction at all, in either mode.
                     Select Case True
@@ -74,8 +74,8 @@ Namespace Compilation.IP
                             ' shift uses.
                             Me.m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the StatusFlags of the Analog Value",
                           New LiteralParameter(1, 2)))
-                            Me.m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushData, "Push " & CInt(BacnetStatusFlagBit.OutOfService).ToString() & " to specify the number of bits to shift.",
-                          New IPDataParameter(CInt(BacnetStatusFlagBit.OutOfService))))
+                            Me.m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushData, "Push " & CInt(Network.Data.Bacnet.StatusFlags.OutOfService).ToString() & " to specify the number of bits to shift.",
+                          New IPDataParameter(CInt(Network.Data.Bacnet.StatusFlags.OutOfService))))
                             Me.m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.BitShiftRight, "Shift the flags to read the OutOfService"))
                             ' The mask after the shift removes every higher flag bit. Without it,
                             ' the port would carry the remaining flags rather than 0 or 1.
@@ -96,8 +96,8 @@ Namespace Compilation.IP
                         Case port Is instance.InAlarmOutput
                             Me.m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the StatusFlags of the Analog Value",
                           New LiteralParameter(1, 2)))
-                            Me.m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushData, "Push " & CInt(BacnetStatusFlagBit.InAlarm).ToString() & " to specify the number of bits to shift.",
-                          New IPDataParameter(CInt(BacnetStatusFlagBit.InAlarm))))
+                            Me.m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushData, "Push " & CInt(Network.Data.Bacnet.StatusFlags.InAlarm).ToString() & " to specify the number of bits to shift.",
+                          New IPDataParameter(CInt(Network.Data.Bacnet.StatusFlags.InAlarm))))
                             Me.m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.BitShiftRight, "Shift the flags to read the InAlarm"))
                             Me.m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushData, "Push 1 to mask the bit.",
                           New IPDataParameter(1)))
@@ -108,8 +108,8 @@ Namespace Compilation.IP
                         Case port Is instance.FaultOutput
                             Me.m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the StatusFlags of the Analog Value",
                           New LiteralParameter(1, 2)))
-                            Me.m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushData, "Push " & CInt(BacnetStatusFlagBit.Fault).ToString() & " to specify the number of bits to shift.",
-                          New IPDataParameter(CInt(BacnetStatusFlagBit.Fault))))
+                            Me.m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushData, "Push " & CInt(Network.Data.Bacnet.StatusFlags.Fault).ToString() & " to specify the number of bits to shift.",
+                          New IPDataParameter(CInt(Network.Data.Bacnet.StatusFlags.Fault))))
                             Me.m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.BitShiftRight, "Shift the flags to read the Fault"))
                             Me.m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushData, "Push 1 to mask the bit.",
                           New IPDataParameter(1)))
@@ -127,7 +127,7 @@ Namespace Compilation.IP
             ' otherwise.
             Dim instance As GenericBacnetIPBinaryValue = node.Block
             Select Case generationMode
-                Case InstructionGenerationMode.Set
+                Case InstructionGenerationMode.WriteValue
                     ' Visual Basic cases never fall through, so each port emits only the
                     ' instructions in its own case.
                     Select Case True
@@ -172,8 +172,8 @@ Namespace Compilation.IP
                           New LiteralParameter(5, 2)))
                             ' This produces (flags >> OutOfService bit) And 1, which leaves 0 or 1
                             ' on the stack.
-                            Me.m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushData, "Push " & CInt(BacnetStatusFlagBit.OutOfService).ToString() & " to specify the number of bits to shift.",
-                          New IPDataParameter(CInt(BacnetStatusFlagBit.OutOfService))))
+                            Me.m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushData, "Push " & CInt(Network.Data.Bacnet.StatusFlags.OutOfService).ToString() & " to specify the number of bits to shift.",
+                          New IPDataParameter(CInt(Network.Data.Bacnet.StatusFlags.OutOfService))))
                             Me.m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.BitShiftRight, "Shift the flags to read the OutOfService"))
                             Me.m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushData, "Push 1 to mask the bit.",
                           New IPDataParameter(1)))
@@ -187,8 +187,8 @@ Namespace Compilation.IP
                         Case port Is instance.InAlarmOutput
                             Me.m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the StatusFlags of the Binary Value",
                           New LiteralParameter(5, 2)))
-                            Me.m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushData, "Push " & CInt(BacnetStatusFlagBit.InAlarm).ToString() & " to specify the number of bits to shift.",
-                          New IPDataParameter(CInt(BacnetStatusFlagBit.InAlarm))))
+                            Me.m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushData, "Push " & CInt(Network.Data.Bacnet.StatusFlags.InAlarm).ToString() & " to specify the number of bits to shift.",
+                          New IPDataParameter(CInt(Network.Data.Bacnet.StatusFlags.InAlarm))))
                             Me.m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.BitShiftRight, "Shift the flags to read the InAlarm"))
                             Me.m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushData, "Push 1 to mask the bit.",
                           New IPDataParameter(1)))
@@ -196,8 +196,8 @@ Namespace Compilation.IP
                         Case port Is instance.FaultOutput
                             Me.m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the StatusFlags of the Binary Value",
                           New LiteralParameter(5, 2)))
-                            Me.m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushData, "Push " & CInt(BacnetStatusFlagBit.Fault).ToString() & " to specify the number of bits to shift.",
-                          New IPDataParameter(CInt(BacnetStatusFlagBit.Fault))))
+                            Me.m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushData, "Push " & CInt(Network.Data.Bacnet.StatusFlags.Fault).ToString() & " to specify the number of bits to shift.",
+                          New IPDataParameter(CInt(Network.Data.Bacnet.StatusFlags.Fault))))
                             Me.m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.BitShiftRight, "Shift the flags to read the Fault"))
                             Me.m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushData, "Push 1 to mask the bit.",
                           New IPDataParameter(1)))
@@ -223,7 +223,7 @@ Namespace Compilation.IP
             ' otherwise.
             Dim instance As GenericBacnetIPMultiStateValue = node.Block
             Select Case generationMode
-                Case InstructionGenerationMode.Set
+                Case InstructionGenerationMode.WriteValue
                     ' The multi-state block has no alarm-value or counter ports in this method.
                     ' Those ports would match nothing and emit no instruction.
                     Select Case True
@@ -260,8 +260,8 @@ Namespace Compilation.IP
                           New LiteralParameter(9, 2)))
                             ' The bit position is pushed as the shift count, then masked with 1,
                             ' so the port gets 0 or 1.
-                            Me.m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushData, "Push " & CInt(BacnetStatusFlagBit.OutOfService).ToString() & " to specify the number of bits to shift.",
-                          New IPDataParameter(CInt(BacnetStatusFlagBit.OutOfService))))
+                            Me.m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushData, "Push " & CInt(Network.Data.Bacnet.StatusFlags.OutOfService).ToString() & " to specify the number of bits to shift.",
+                          New IPDataParameter(CInt(Network.Data.Bacnet.StatusFlags.OutOfService))))
                             Me.m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.BitShiftRight, "Shift the flags to read the OutOfService"))
                             Me.m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushData, "Push 1 to mask the bit.",
                           New IPDataParameter(1)))
@@ -280,8 +280,8 @@ Namespace Compilation.IP
                         Case port Is instance.InAlarmOutput
                             Me.m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the StatusFlags of the MultiState Value",
                           New LiteralParameter(9, 2)))
-                            Me.m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushData, "Push " & CInt(BacnetStatusFlagBit.InAlarm).ToString() & " to specify the number of bits to shift.",
-                          New IPDataParameter(CInt(BacnetStatusFlagBit.InAlarm))))
+                            Me.m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushData, "Push " & CInt(Network.Data.Bacnet.StatusFlags.InAlarm).ToString() & " to specify the number of bits to shift.",
+                          New IPDataParameter(CInt(Network.Data.Bacnet.StatusFlags.InAlarm))))
                             Me.m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.BitShiftRight, "Shift the flags to read the InAlarm"))
                             Me.m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushData, "Push 1 to mask the bit.",
                           New IPDataParameter(1)))
@@ -290,8 +290,8 @@ Namespace Compilation.IP
                         Case port Is instance.FaultOutput
                             Me.m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the StatusFlags of the MultiState Value",
                           New LiteralParameter(9, 2)))
-                            Me.m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushData, "Push " & CInt(BacnetStatusFlagBit.Fault).ToString() & " to specify the number of bits to shift.",
-                          New IPDataParameter(CInt(BacnetStatusFlagBit.Fault))))
+                            Me.m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushData, "Push " & CInt(Network.Data.Bacnet.StatusFlags.Fault).ToString() & " to specify the number of bits to shift.",
+                          New IPDataParameter(CInt(Network.Data.Bacnet.StatusFlags.Fault))))
                             Me.m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.BitShiftRight, "Shift the flags to read the Fault"))
                             Me.m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushData, "Push 1 to mask the bit.",
                           New IPDataParameter(1)))

@@ -42,7 +42,7 @@ Namespace Compilation.IP
             Dim block As Gpl.Model.Shapes.Blocks.IP.GenericBacnetIPNetworkValue = DirectCast(node.Block, Gpl.Model.Shapes.Blocks.IP.GenericBacnetIPNetworkValue)
             ' Any mode other than Write is treated as a read. Ports not listed in either Select
             ' emit nothing.
-            If generationMode = StackBased.InstructionGenerationMode.Write Then
+            If generationMode = StackBased.InstructionGenerationMode.WriteValue Then
                 Select Case True
                     Case port Is block.InputInput
                         ' The value input is written with a priority through property 45. The read
@@ -137,7 +137,7 @@ Namespace Compilation.IP
             End If
 
             'push the number of registery to access
-            If generationMode = StackBased.InstructionGenerationMode.Write Then
+            If generationMode = StackBased.InstructionGenerationMode.WriteValue Then
                 Select Case True
                     ' Alarm setpoints push the plain register number, not a packed module/register
                     ' value, just before the PopDevice on property 115.
@@ -371,7 +371,7 @@ Namespace Compilation.IP
             ' register is then substituted, so the rest of the instructions are still emitted with
             ' the same shape and the compilation can keep collecting errors.
             If register Is Nothing Then
-                m_Compiler.Output.AddError(node.Block, Nothing, Nothing, node.Block.Document, "The register '" & block.Register & "' cannot be found.", ErrorSeverity.Severe)
+                m_Compiler.Output.AddError(node.Block, Nothing, Nothing, node.Block.Document, "The register '" & block.Register & "' cannot be found.", ErrorSeverity.Critical)
                 register = New SmartVueValueRegister()
             End If
 
@@ -380,13 +380,13 @@ Namespace Compilation.IP
             ' register index of 65536 or more would spill into the module bits.
             Dim val As Integer = (block.Index << 16) Or register.GetIndex(True)
 
-            If generationMode = StackBased.InstructionGenerationMode.Write Then
+            If generationMode = StackBased.InstructionGenerationMode.WriteValue Then
 
                 'if the register is read only then an error occured
                 If register.IsDefaultRegister Then
                     ' Writing to a default register is reported as a severe error attached to the
                     ' input port. The write instructions below are still emitted.
-                    m_Compiler.Output.AddError(node.Block, Nothing, block.InputInput, node.Block.Document, "The register '" & block.Register & "' is read only.", ErrorSeverity.Severe)
+                    m_Compiler.Output.AddError(node.Block, Nothing, block.InputInput, node.Block.Document, "The register '" & block.Register & "' is read only.", ErrorSeverity.Critical)
                 End If
 
                 ' The packed address is pushed immediately before the PopDevice so that it is on
@@ -463,11 +463,11 @@ Namespace Compilation.IP
                 register = sceneResource.SceneManager.GetRegister(block.Register)
             End If
             If register Is Nothing Then
-                m_Compiler.Output.AddError(node.Block, Nothing, Nothing, node.Block.Document, "The register '" & block.Register & "' cannot be found.", ErrorSeverity.Severe)
+                m_Compiler.Output.AddError(node.Block, Nothing, Nothing, node.Block.Document, "The register '" & block.Register & "' cannot be found.", ErrorSeverity.Critical)
                 register = New SmartVueValueRegister()
             End If
             'push the index (the index returned by the get register is zero based)
-            If generationMode = StackBased.InstructionGenerationMode.Compute Then
+            If generationMode = StackBased.InstructionGenerationMode.ReadValue Then
 
                 ' GetIndex is zero based while the selector pushes a one-based index, so register
                 ' index 0 is pushed as 1. Only the register index is pushed, without the module
@@ -507,7 +507,7 @@ Namespace Compilation.IP
             ' A missing condition is reported against the calling port, and a new
             ' SmartVueCondition is used so that its default Index still yields a packed value.
             If condition Is Nothing Then
-                m_Compiler.Output.AddError(node.Block, Nothing, port, node.Block.Document, "The condition '" & block.Condition & "' cannot be found.", ErrorSeverity.Severe)
+                m_Compiler.Output.AddError(node.Block, Nothing, port, node.Block.Document, "The condition '" & block.Condition & "' cannot be found.", ErrorSeverity.Critical)
                 condition = New SmartVueCondition()
             End If
 
@@ -515,7 +515,7 @@ Namespace Compilation.IP
             ' the condition index in the low 16 bits. Both read and write use property 84.
             Dim val As Integer = (block.Index << 16) Or condition.Index
 
-            If generationMode = StackBased.InstructionGenerationMode.Write Then
+            If generationMode = StackBased.InstructionGenerationMode.WriteValue Then
                 m_Compiler.Output.AddCodeInstruction( _
                         New IPInstruction( _
                         IPInstructionCode.PushData, _
@@ -568,12 +568,12 @@ Namespace Compilation.IP
             Dim condition As SmartVueCondition = sceneResource.SceneManager.GetCondition(block.Condition)
 
             If condition Is Nothing Then
-                m_Compiler.Output.AddError(node.Block, Nothing, port, node.Block.Document, "The condition '" & block.Condition & "' cannot be found.", ErrorSeverity.Severe)
+                m_Compiler.Output.AddError(node.Block, Nothing, port, node.Block.Document, "The condition '" & block.Condition & "' cannot be found.", ErrorSeverity.Critical)
                 condition = New SmartVueCondition()
             End If
 
             'compute the index to read or write.
-            If generationMode = StackBased.InstructionGenerationMode.Compute Then
+            If generationMode = StackBased.InstructionGenerationMode.ReadValue Then
 
                 ' The condition index is pushed one-based, so condition index 3 is pushed as 4.
                 ' Only Compute mode emits an instruction.

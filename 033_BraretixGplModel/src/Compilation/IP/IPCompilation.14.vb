@@ -21,7 +21,7 @@ Namespace Compilation.IP
                   m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PopDevice, "Write the zero calibration", New LiteralParameter(76, 2)))
 
             End Select
-         ElseIf generationMode = InstructionGenerationMode.LoadValue Then
+         ElseIf generationMode = InstructionGenerationMode.ReadValue Then
             ' Every port is read the same way, since this block has a single readable value.
             m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushData, "Push 104 to specify the index of the input in the device.", New IPDataParameter(104)))
             m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the differential pressure output", New LiteralParameter(77, 2)))
@@ -156,7 +156,7 @@ Namespace Compilation.IP
             Else
                m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PopDevice, "Write the ModbusPoint " & lPoint.Name.Value, New LiteralParameter(189, 2)))
             End If
-         ElseIf generationMode = InstructionGenerationMode.LoadValue Then
+         ElseIf generationMode = InstructionGenerationMode.ReadValue Then
             m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushData, "Push " & lIndex & " to specify the device index and point id to read.", New IPDataParameter(lIndex)))
             ' In load mode a ".Trigger" port falls through to reading the point value.
             If port.Name.EndsWith(".Update") Then
@@ -170,7 +170,7 @@ Namespace Compilation.IP
       End Sub
 
       Protected Overridable Sub GenerateIsNull(compiler As StackBasedCodeCompiler, node As CompilationNode, generationMode As InstructionGenerationMode, port As Shapes.Blocks.IPort)
-         If generationMode = InstructionGenerationMode.LoadValue Then
+         If generationMode = InstructionGenerationMode.ReadValue Then
             ' No operand is emitted, and nothing is emitted in write mode.
             m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.IsNull))
          End If
@@ -179,7 +179,7 @@ Namespace Compilation.IP
       Protected Overridable Sub GenerateDeviceInfo(compiler As StackBasedCodeCompiler, node As CompilationNode, generationMode As InstructionGenerationMode, port As Shapes.Blocks.IPort)
          Dim lBlock = CType(node.Block, Shapes.Blocks.IP.IPDeviceInfo)
 
-         If generationMode = InstructionGenerationMode.LoadValue Then
+         If generationMode = InstructionGenerationMode.ReadValue Then
             Select Case True
                Case port Is lBlock.InternalVariablesQuantityOutput
                   ' The count is taken from the project when it is compiled and pushed as a

@@ -32,7 +32,7 @@ Namespace Compilation.IP
       Dim indexCopy As Integer = block.Index << DefaultWritePriority
       Dim inputOrOutputIndex As Integer
 
-      If generationMode = InstructionGenerationMode.Write Then
+      If generationMode = InstructionGenerationMode.WriteValue Then
 
         ' In write mode the element number is the port's position among the block's inputs. If the
         ' port is not in that list, IndexOf gives -1, and -1 Or anything is -1.
@@ -150,7 +150,7 @@ Namespace Compilation.IP
       Dim name As String = port.Name
       ' Any mode other than Write searches the read points, but only Read and Write emit code
       ' below.
-      Dim accessType As ModbusPointAccessType = If(generationMode = InstructionGenerationMode.Write, ModbusPointAccessType.Write, ModbusPointAccessType.Read)
+      Dim accessType As ModbusPointAccessType = If(generationMode = InstructionGenerationMode.WriteValue, ModbusPointAccessType.WriteOnly, ModbusPointAccessType.ReadOnly)
       Dim resource As IPGenericExtensionResource = DirectCast(extension.IndexProperty.Resource, IPGenericExtensionResource)
       ' The point is matched by both name and access type, and the first match wins on duplicates.
       ' If no point matches, point is Nothing and the next line throws a NullReferenceException.
@@ -160,10 +160,10 @@ Namespace Compilation.IP
       Dim indexCopy As Integer = (resource.Index << DefaultWritePriority) Or point.Id.Value
 
       ' Push the element number to select the option value
-      If generationMode = InstructionGenerationMode.Write Then
+      If generationMode = InstructionGenerationMode.WriteValue Then
         m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushData, "Push " & indexCopy & " to specify the generic extension index and point id to write.", New IPDataParameter(indexCopy)))
         m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PopDevice, "Write the value of the generic extension point " & point.Name.Value, New LiteralParameter(196, 2)))
-      ElseIf generationMode = InstructionGenerationMode.Read Then
+      ElseIf generationMode = InstructionGenerationMode.ReadValue Then
         m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushData, "Push " & indexCopy & " to specify the generic extension index and point id to read.", New IPDataParameter(indexCopy)))
         m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the value of the generic extension point " & point.Name.Value, New LiteralParameter(197, 2)))
       End If
@@ -186,7 +186,7 @@ Namespace Compilation.IP
       ' A negative index and a missing resource are both fatal. Compilation state is set to False
       ' so later calls return without adding a second error.
       If block.Index < 0 OrElse block.IndexProperty.Resource Is Nothing Then
-        compiler.Output.AddError(block, Nothing, Nothing, DirectCast(block, Block).Document, String.Format("The block '{0}' is not associated with any resource.", CObj(DirectCast(block, Block).Name)), ErrorSeverity.FatalError)
+        compiler.Output.AddError(block, Nothing, Nothing, DirectCast(block, Block).Document, String.Format("The block '{0}' is not associated with any resource.", CObj(DirectCast(block, Block).Name)), ErrorSeverity.Critical)
         compiler.SetCompilationState(Of Nullable(Of Boolean))(block, False)
 
         Return False
@@ -336,7 +336,7 @@ Namespace Compilation.IP
       Dim loader As DynamicAssemblyLoader = DirectCast(node.Block, DynamicAssemblyLoader)
       ' Code is emitted only once per loader, when its first input is written. All other ports and
       ' modes produce nothing.
-      If generationMode <> InstructionGenerationMode.Write OrElse port IsNot loader.InputPorts(0) Then
+      If generationMode <> InstructionGenerationMode.WriteValue OrElse port IsNot loader.InputPorts(0) Then
         Return
       End If
 

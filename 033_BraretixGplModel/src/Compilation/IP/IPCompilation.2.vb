@@ -25,7 +25,7 @@ Namespace Compilation.IP
             ' anything, for every port and in both modes.
             If (VerifyResourceIndex(compiler, DirectCast(node.Block, ILimitedResource)) = False) Then Return
 
-            If (generationMode = InstructionGenerationMode.Write) Then
+            If (generationMode = InstructionGenerationMode.WriteValue) Then
                 'Write data to the hardware
                 Select Case (True)
                     ' Every device access below pushes the block index first and then issues the

@@ -24,7 +24,7 @@ Partial Public Class IPCompilation
         If VerifyResourceIndex(compiler, node.Block) Then
             ' WritingInstructions handles the input ports, which pop values into the device. Any
             ' other mode handles the output ports, which push values read from the device.
-            If generationMode = InstructionGenerationMode.WritingInstructions Then
+            If generationMode = InstructionGenerationMode.WriteValue Then
                 ' Cases are matched by reference identity of the port. A port matching no case
                 ' produces no instructions and no error.
                 Select Case True

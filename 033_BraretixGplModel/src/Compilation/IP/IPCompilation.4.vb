@@ -34,7 +34,7 @@ Namespace Compilation.IP
                     m_Compiler.Output.AddError(node.Block, Nothing, Nothing, node.Block.Document, "A valid floating pair must be selected.", 0)
                 End If
             End If
-            If generationMode = InstructionGenerationMode.WriteOutput Then
+            If generationMode = InstructionGenerationMode.WriteValue Then
                 ' A priority write is rejected unless the position input is also wired, and the
                 ' early return means no instructions are emitted for this port.
                 If port Is floatingOutput.PriorityInput AndAlso Not floatingOutput.IsPositionInputConnected() Then
@@ -162,7 +162,7 @@ Namespace Compilation.IP
             Dim lcdscreen = TryCast(node.Block, IPLcdScreen)
             If Not VerifyResourceIndex(compiler, CType(node.Block, ILimitedResource)) Then Return
             ' The screen has no writable ports, so write mode emits nothing.
-            If generationMode = InstructionGenerationMode.WriteOutput Then
+            If generationMode = InstructionGenerationMode.WriteValue Then
                 Return
             End If
             ' Reliability is the only port that produces code. Any other port emits no
@@ -182,7 +182,7 @@ Namespace Compilation.IP
         ''' one-wide literal.
         ''' </summary>
         Private Sub GenerateCodeScanTime(ByVal compiler As StackBasedCodeCompiler, ByVal node As CompilationNode, ByVal generationMode As InstructionGenerationMode, ByVal port As IPort)
-            If generationMode = InstructionGenerationMode.WriteOutput Then
+            If generationMode = InstructionGenerationMode.WriteValue Then
                 Return
             End If
 

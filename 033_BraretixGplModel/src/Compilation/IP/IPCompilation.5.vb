@@ -24,7 +24,7 @@ Partial Public Class IPCompilation
 
         ' Only evaluation emits code. A weather block is read-only, so any other mode adds
         ' nothing.
-        If generationMode = InstructionGenerationMode.Evaluation Then
+        If generationMode = InstructionGenerationMode.ReadValue Then
 
             ' The literal in each case picks the element to read. The enum name only labels the
             ' instruction text. A port that matches no case adds nothing.
@@ -269,7 +269,7 @@ Partial Public Class IPCompilation
 
         ' The index is pushed last, so it is on top of the stack when PopDevice 47 runs. The same
         ' literal 47 is used for every timer read and write in this file.
-        If generationMode = InstructionGenerationMode.Assignment Then
+        If generationMode = InstructionGenerationMode.WriteValue Then
             ' Push the index of the element.
             Me.m_Compiler.Output.AddCodeInstruction(
                     New IPInstruction(
@@ -357,7 +357,7 @@ Partial Public Class IPCompilation
                         ' When the flag is clear, execution jumps straight to copyChangedValue.
                         ' The read value is then persisted unchanged and stays as the output.
                         Dim branch As IPInstruction = DirectCast(Me.m_Compiler.CreateBranchInstruction(
-                                InstructionCode.BranchIndirectIfFalse,
+                                InstructionCode.BranchZero,
                                 "If the reset flag is not set, skip the next instructions.",
                                 copyChangedValue), IPInstruction)
 
@@ -442,7 +442,7 @@ Partial Public Class IPCompilation
         ' DirectCast throws InvalidCastException if the node holds a block of any other type.
         Dim timer = DirectCast(node.Block, Shapes.Blocks.GenericInternalTimer)
 
-        If generationMode = InstructionGenerationMode.Assignment Then
+        If generationMode = InstructionGenerationMode.WriteValue Then
 
             ' Only InputInput produces a write in assignment mode. Any other port adds nothing.
             Select Case port Is timer.InputInput

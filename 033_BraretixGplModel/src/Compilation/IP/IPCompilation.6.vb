@@ -26,7 +26,7 @@ Namespace Compilation.IP
             End If
 
             'INIT
-            If generationMode = InstructionGenerationMode.Init Then
+            If generationMode = InstructionGenerationMode.WriteValue Then
                 ' Generate instructions for input ack binding
                 Select Case True
                     ' Only the Reset check applies to this port. When Reset is connected the case
@@ -240,7 +240,7 @@ Namespace Compilation.IP
             End If
 
             'INIT
-            If generationMode = InstructionGenerationMode.Init Then
+            If generationMode = InstructionGenerationMode.WriteValue Then
 
 
             Else
@@ -394,7 +394,7 @@ Namespace Compilation.IP
             End If
 
             'INIT
-            If generationMode = InstructionGenerationMode.Init Then
+            If generationMode = InstructionGenerationMode.WriteValue Then
 
 
             Else
@@ -458,7 +458,7 @@ Namespace Compilation.IP
         Protected Overridable Sub GenerateAdvancedMath(compiler As StackBasedCodeCompiler, node As CompilationNode, generationMode As InstructionGenerationMode, port As IPort)
             ' Math blocks emit only in Normal mode, as a single opcode that works on operands
             ' already pushed by the input wires. A block type not listed here emits nothing.
-            If generationMode = InstructionGenerationMode.Normal Then
+            If generationMode = InstructionGenerationMode.ReadValue Then
                 ' Select Case True takes the first TypeOf that matches. A listed type that derives
                 ' from another listed type must come before it.
                 Select Case True
@@ -495,7 +495,7 @@ Namespace Compilation.IP
             ' Psychrometric blocks also emit only in Normal mode, one opcode per block. The
             ' WetBulb2, Enthalpy2 and DewPoint2 blocks map to the WetBulb, Enthalpy and DewPoint
             ' opcodes.
-            If generationMode = InstructionGenerationMode.Normal Then
+            If generationMode = InstructionGenerationMode.ReadValue Then
                 Select Case True
                     Case TypeOf node.Block Is RelativeHumidity
                         m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.RelativeHumidity))

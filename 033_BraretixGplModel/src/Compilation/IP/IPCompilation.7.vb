@@ -35,7 +35,7 @@ Namespace Compilation.IP
             ' Only Reading is handled. In any other generation mode no instruction is emitted for
             ' an OpenADR block.
             Select Case generationMode
-                Case StackBased.InstructionGenerationMode.Reading
+                Case StackBased.InstructionGenerationMode.ReadValue
                     Select Case True
                         ' Every OpenADR read pushes the fixed element index 100000 rather than a
                         ' per-block index, so all OpenADR blocks address the same element.
@@ -106,7 +106,7 @@ Namespace Compilation.IP
             ' writing code is emitted for this block.
             If Not VerifyResourceIndex(compiler, node.Block) Then Return
             Select Case generationMode
-                Case StackBased.InstructionGenerationMode.Writing
+                Case StackBased.InstructionGenerationMode.WriteValue
                     ' These two values are filled by the port match below and consumed by the
                     ' shared index push and PopDevice after the Select.
                     Dim property_name As String = ""
@@ -181,7 +181,7 @@ Namespace Compilation.IP
 
                 ' Unlike the OpenADR block, every PID loop read addresses the block's own element
                 ' through block.Index.
-                Case StackBased.InstructionGenerationMode.Reading
+                Case StackBased.InstructionGenerationMode.ReadValue
                     Select Case True
                         Case port Is block.OutputOutput
                             m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushData, "Push " & CStr(block.Index) & " to specify the index of the element to read.", _

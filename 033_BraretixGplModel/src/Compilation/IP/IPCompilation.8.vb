@@ -31,7 +31,7 @@ Partial Public Class IPCompilation
                Return
         End If
         ' Any mode other than GenerateCode falls through to the read branch.
-        If (generationMode = InstructionGenerationMode.GenerateCode) Then
+        If (generationMode = InstructionGenerationMode.WriteValue) Then
             ' Ports are matched by reference identity and the first matching case wins; a port
             ' with no case emits nothing.
             Select Case True
@@ -55,7 +55,7 @@ Partial Public Class IPCompilation
                 ' when Input is left unconnected.
                 Case port Is block.PriorityInput
                     If Not block.IsInputConnected Then
-                        m_Compiler.Output.AddError(node.Block, Nothing, CType(block.PriorityInput, IPort), node.Block.Document, "Input port must also be connected when priority port is connected", ErrorSeverity.Highlight)
+                        m_Compiler.Output.AddError(node.Block, Nothing, CType(block.PriorityInput, IPort), node.Block.Document, "Input port must also be connected when priority port is connected", ErrorSeverity.Warning)
                     End If
 
                 ' Same push-index-then-PopDevice pattern as the other triggers, differing only in
@@ -224,7 +224,7 @@ Partial Public Class IPCompilation
             Return
         End If
 
-        If (generationMode = InstructionGenerationMode.GenerateCode) Then
+        If (generationMode = InstructionGenerationMode.WriteValue) Then
             ' Ports are matched by reference identity; a port with no case emits nothing.
             Select Case True
 
@@ -244,7 +244,7 @@ Partial Public Class IPCompilation
                 ' unconnected.
                 Case port Is block.PriorityInput
                     If Not block.IsInputConnected Then
-                        m_Compiler.Output.AddError(node.Block, Nothing, CType(block.PriorityInput, IPort), node.Block.Document, "Input port must also be connected when priority port is connected", ErrorSeverity.Highlight)
+                        m_Compiler.Output.AddError(node.Block, Nothing, CType(block.PriorityInput, IPort), node.Block.Document, "Input port must also be connected when priority port is connected", ErrorSeverity.Warning)
                     End If
 
                 Case port Is block.AlarmValueInput

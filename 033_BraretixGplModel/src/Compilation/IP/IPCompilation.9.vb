@@ -28,7 +28,7 @@ Namespace Compilation.IP
 
             Select Case generationMode
 
-                Case InstructionGenerationMode.Pulling
+                Case InstructionGenerationMode.ReadValue
                     Select Case port
                         Case block.OutputOutput '0x2D (45) Present Value
                             ' Every device read is a pair. The element index is pushed first, then
@@ -72,7 +72,7 @@ Namespace Compilation.IP
                                                                                    New LiteralParameter(259.0, 2)))
                     End Select
 
-                Case InstructionGenerationMode.Pushing 'Only non readonly can be used in a write
+                Case InstructionGenerationMode.WriteValue 'Only non readonly can be used in a write
                     Select Case port
                         Case block.InputInput
                             m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushData, $"Push {block.Index} to specify the index of the element to read.",
@@ -111,7 +111,7 @@ Namespace Compilation.IP
                             ' The trend log is looked up from the resource behind the block's
                             ' index property. The whole instruction sequence is left to the shared
                             ' generator, so no index is pushed here.
-                            Dim trendLog As IPBacnetTrendLogResource = block.IndexProperty.Resource.GetTrendLogResource()
+                            Dim trendLog As BacnetIPTrendLogResource = CType(block.IndexProperty.Resource, BacnetIPNetworkValueResource).GetTrendLogResource()
                             GenerateTriggerTrendLogInstructions(compiler, node, port, trendLog)
 
                     End Select
@@ -131,7 +131,7 @@ Namespace Compilation.IP
             End If
 
             Select Case generationMode
-                Case InstructionGenerationMode.Pushing
+                Case InstructionGenerationMode.WriteValue
                     Select Case port
                         Case block.InputInput
                             'push index value
@@ -160,7 +160,7 @@ Namespace Compilation.IP
                             ' The trend log trigger is delegated in the same way as for the
                             ' network value, with the resource taken from the block's index
                             ' property.
-                            Dim trendLog As IPBacnetTrendLogResource = block.IndexProperty.Resource.GetTrendLogResource()
+                            Dim trendLog As BacnetIPTrendLogResource = CType(block.IndexProperty.Resource, BacnetIPObjectResource).GetTrendLogResource()
                             GenerateTriggerTrendLogInstructions(compiler, node, port, trendLog)
 
                         Case block.TriggerBroadcastInput
@@ -180,7 +180,7 @@ Namespace Compilation.IP
                                                                                    New LiteralParameter(215.0, 2)))
                     End Select
 
-                Case InstructionGenerationMode.Pulling
+                Case InstructionGenerationMode.ReadValue
                     Select Case port
                         Case block.OutOutput 'Property 0x08 (8) PresentValue
                             m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushData, $"Push {block.Index} to specify the index of the element to read.",
@@ -205,8 +205,8 @@ Namespace Compilation.IP
                             ' The flags are read first and the shift count is pushed second.
                             ' BitShiftRight then works on these two in that order, so the pushes
                             ' must not be swapped.
-                            m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushData, $"Push {BacnetIPObjectResource.OUT_OF_SERVICE_BIT} to specify the number of bits to shift.",
-                                                                                   New IPDataParameter(BacnetIPObjectResource.OUT_OF_SERVICE_BIT)))
+                            m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushData, $"Push {CInt(Network.Data.Bacnet.StatusFlags.OutOfService)} to specify the number of bits to shift.",
+                                                                                   New IPDataParameter(CInt(Network.Data.Bacnet.StatusFlags.OutOfService))))
 
                             m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.BitShiftRight, "Shift the flags to read the OutOfService"))
 
@@ -245,8 +245,8 @@ Namespace Compilation.IP
 
                             ' The same shift-then-mask sequence as OutOfService, using the
                             ' in-alarm bit constant.
-                            m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushData, $"Push {BacnetIPObjectResource.IN_ALARM_BIT} to specify the number of bits to shift.",
-                                                                                   New IPDataParameter(BacnetIPObjectResource.IN_ALARM_BIT)))
+                            m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushData, $"Push {CInt(Network.Data.Bacnet.StatusFlags.InAlarm)} to specify the number of bits to shift.",
+                                                                                   New IPDataParameter(CInt(Network.Data.Bacnet.StatusFlags.InAlarm))))
 
                             m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.BitShiftRight, "Shift the flags to read the InAlarm"))
 
@@ -264,8 +264,8 @@ Namespace Compilation.IP
 
                             ' The same shift-then-mask sequence as OutOfService, using the fault
                             ' bit constant.
-                            m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushData, $"Push {BacnetIPObjectResource.FAULT_BIT} to specify the number of bits to shift.",
-                                                                                   New IPDataParameter(BacnetIPObjectResource.FAULT_BIT)))
+                            m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushData, $"Push {CInt(Network.Data.Bacnet.StatusFlags.Fault)} to specify the number of bits to shift.",
+                                                                                   New IPDataParameter(CInt(Network.Data.Bacnet.StatusFlags.Fault))))
 
                             m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.BitShiftRight, "Shift the flags to read the Fault"))
 
@@ -291,7 +291,7 @@ Namespace Compilation.IP
 
             ' Uses "<> Pushing" rather than "= Pulling", so any generation mode other than Pushing
             ' produces these reads. Pushing mode emits nothing for this block.
-            If (generationMode <> InstructionGenerationMode.Pushing) Then
+            If (generationMode <> InstructionGenerationMode.WriteValue) Then
                 Select Case port
                     ' As on the other blocks, Number is the constant Index + 1 with no device
                     ' read.

@@ -44,7 +44,7 @@ Namespace Compilation.IP
 
             ' Write mode handles the block's input ports; every other generation mode falls to the
             ' read branch and its output ports.
-            If generationMode = InstructionGenerationMode.Write Then
+            If generationMode = InstructionGenerationMode.WriteValue Then
                 ' Select Case True runs the first Case whose port is the same instance (Is) as the
                 ' requested port. Ports are matched by reference, not by name, and a port that
                 ' matches no Case emits nothing and reports nothing.
@@ -215,7 +215,7 @@ Namespace Compilation.IP
 
             End If
 
-            If generationMode = InstructionGenerationMode.Write Then
+            If generationMode = InstructionGenerationMode.WriteValue Then
                 Select Case True
 
                     ' The instruction family is chosen per port, not derived from the element
@@ -229,7 +229,7 @@ Namespace Compilation.IP
                                                                                New IPDataParameter(inputIndex)))
 
                         ' Write the light output Function
-                        m_Compiler.Output.AddCodeInstruction(New BacnetInstruction(BacnetInstructionCode.WritePropertyMuliple,
+                        m_Compiler.Output.AddCodeInstruction(New BacnetInstruction(BacnetInstructionCode.PopDevice,
                                                                            "Write the Function value.",
                                                                            New LiteralParameter(135, 2)))
                     ' Element 131 is also the one read back as the Output value in the read
@@ -251,7 +251,7 @@ Namespace Compilation.IP
                                                                        New IPDataParameter(inputIndex)))
 
                         ' Write the light output DimmingEnabled
-                        m_Compiler.Output.AddCodeInstruction(New BacnetInstruction(BacnetInstructionCode.WriteProperty,
+                        m_Compiler.Output.AddCodeInstruction(New BacnetInstruction(BacnetInstructionCode.PopDevice,
                                                                        "Write the DimmingEnabled value.",
                                                                        New LiteralParameter(134, 2)))
                     Case port Is lightOutputBlock.TriggerInput
@@ -261,7 +261,7 @@ Namespace Compilation.IP
                                                                        New IPDataParameter(inputIndex)))
 
                         ' Write the light output Trigger
-                        m_Compiler.Output.AddCodeInstruction(New BacnetInstruction(BacnetInstructionCode.WriteProperty,
+                        m_Compiler.Output.AddCodeInstruction(New BacnetInstruction(BacnetInstructionCode.PopDevice,
                                                                        "Write the Trigger value.",
                                                                        New LiteralParameter(140, 2)))
 
@@ -320,7 +320,7 @@ Namespace Compilation.IP
                                                                        New IPDataParameter(inputIndex)))
 
                         ' Read the light output Output
-                        m_Compiler.Output.AddCodeInstruction(New BacnetInstruction(BacnetInstructionCode.ReadProperty,
+                        m_Compiler.Output.AddCodeInstruction(New BacnetInstruction(BacnetInstructionCode.PushDevice,
                                                                                "Read the Output value.",
                                                                                New LiteralParameter(131, 2)))
                     Case port Is lightOutputBlock.FeedbackOutput
@@ -330,7 +330,7 @@ Namespace Compilation.IP
                                                                        New IPDataParameter(inputIndex)))
 
                         ' Read the light output Feedback
-                        m_Compiler.Output.AddCodeInstruction(New BacnetInstruction(BacnetInstructionCode.ReadProperty,
+                        m_Compiler.Output.AddCodeInstruction(New BacnetInstruction(BacnetInstructionCode.PushDevice,
                                                                                "Read the Feedback value.",
                                                                                New LiteralParameter(132, 2)))
                     Case port Is lightOutputBlock.RuntimeOutput
@@ -340,7 +340,7 @@ Namespace Compilation.IP
                                                                                New IPDataParameter(inputIndex)))
 
                         ' Read the light output Runtime
-                        m_Compiler.Output.AddCodeInstruction(New BacnetInstruction(BacnetInstructionCode.ReadProperty,
+                        m_Compiler.Output.AddCodeInstruction(New BacnetInstruction(BacnetInstructionCode.PushDevice,
                                                                                "Read the Runtime value.",
                                                                                New LiteralParameter(133, 2)))
                     Case port Is lightOutputBlock.PriorityOutput
@@ -350,7 +350,7 @@ Namespace Compilation.IP
                                                                                New IPDataParameter(inputIndex)))
 
                         ' Read the light output Priority
-                        m_Compiler.Output.AddCodeInstruction(New BacnetInstruction(BacnetInstructionCode.ReadProperty,
+                        m_Compiler.Output.AddCodeInstruction(New BacnetInstruction(BacnetInstructionCode.PushDevice,
                                                                                "Read the Priority value.",
                                                                                New LiteralParameter(139, 2)))
                     ' Unlike the other light output reads, Reliability goes through IP PushDevice

@@ -145,7 +145,7 @@ Partial Public Class IPCompilation
             ' The generic and controller enums do not always share member names, so this table,
             ' not name matching, decides the mapping. Other examples are Less to LessThan and
             ' LessEqual to LessOrEqual.
-            Case InstructionCode.Noop
+            Case InstructionCode.NoOperation
                 Return New IPInstruction(IPInstructionCode.NoOperation)
             Case InstructionCode.Addition
                 Return New IPInstruction(IPInstructionCode.Addition)
@@ -199,13 +199,13 @@ Partial Public Class IPCompilation
                 Return New IPInstruction(IPInstructionCode.Xor)
             Case InstructionCode.NotEqual
                 Return New IPInstruction(IPInstructionCode.NotEqual)
-            Case InstructionCode.Less
+            Case InstructionCode.LessThan
                 Return New IPInstruction(IPInstructionCode.LessThan)
-            Case InstructionCode.LessEqual
+            Case InstructionCode.LessOrEqual
                 Return New IPInstruction(IPInstructionCode.LessOrEqual)
-            Case InstructionCode.Greater
+            Case InstructionCode.GreaterThan
                 Return New IPInstruction(IPInstructionCode.GreaterThan)
-            Case InstructionCode.GreaterEqual
+            Case InstructionCode.GreaterOrEqual
                 Return New IPInstruction(IPInstructionCode.GreaterOrEqual)
             Case InstructionCode.Switch
                 Return New IPInstruction(IPInstructionCode.Switch)

@@ -81,12 +81,12 @@ Namespace Compilation.IP
     ''' </summary>
     Public Overrides Function IsBranchInstruction(branchType As InstructionCode) As Boolean
       Select Case branchType
-        Case InstructionCode.Call
-          Return Code = IPInstructionCode.Call
-        Case InstructionCode.Jump
-          Return Code = IPInstructionCode.Jump
-        Case InstructionCode.JumpZero
-          Return Code = IPInstructionCode.JumpZero
+        Case InstructionCode.BranchNotZero
+          Return Code = IPInstructionCode.BranchNotZero
+        Case InstructionCode.Branch
+          Return Code = IPInstructionCode.Branch
+        Case InstructionCode.BranchZero
+          Return Code = IPInstructionCode.BranchZero
         Case Else
           Return False
       End Select

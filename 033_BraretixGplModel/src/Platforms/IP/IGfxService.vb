@@ -287,7 +287,7 @@ Namespace Platforms.IP
             ' example, 86400000 is midnight UTC one day after the epoch, then shifted to the
             ' machine's zone.
             Dim timeStampMs As Long = m_ExtraJsonData.Item("timeStamp").ToObject(Of Long)()
-            Dim recordTime = New DateTime(1970, 1, 1, 0, 0, 0, 0, DateTimeKind.Utc)
+            Dim recordTime = New Date(1970, 1, 1, 0, 0, 0, 0, DateTimeKind.Utc)
             recordTime = recordTime.AddMilliseconds(timeStampMs)
             recordTime = recordTime.ToLocalTime()
             m_TimeStamp = recordTime

@@ -36,8 +36,8 @@ Public Class IPAssociationRelationReferenceAnalysisHandler : Inherits ObjectRefe
 
           ' Outside Model scope one reference is enough, so later matches are skipped. Model scope
           ' collects all of them.
-          If (Not hasReference OrElse result.Query.Options.Scope = ReferenceAnalysisScope.Model) Then
-            If (relation.Type = ResourceRelationshipType.BACnetRelation AndAlso
+          If (Not hasReference OrElse result.Query.Options.Scope = ReferenceAnalysisScope.Global) Then
+            If (relation.Type = ResourceRelationshipType.Association AndAlso
               TypeOf relation.FromResource Is BacnetIPFloatingOutputResource) Then
               result.References(referenceable).Add(New IPFloatingPairReferenceInfo(referenceable, relation.FromResource))
               hasReference = True
@@ -60,7 +60,7 @@ Public Class IPAssociationRelationReferenceAnalysisHandler : Inherits ObjectRefe
         Dim relations As List(Of ResourceRelationship) = actuator.GetAllRelations()
         For Each relation As ResourceRelationship In relations
 
-          If (Not hasReference OrElse result.Query.Options.Scope = ReferenceAnalysisScope.Model) Then
+          If (Not hasReference OrElse result.Query.Options.Scope = ReferenceAnalysisScope.Global) Then
 
             ' FromResource is checked first. A relation with a command resource at both ends is
             ' recorded once, through FromResource.
@@ -83,7 +83,7 @@ Public Class IPAssociationRelationReferenceAnalysisHandler : Inherits ObjectRefe
 
         For Each relation As ResourceRelationship In CType(referenceable, ResourceUsageInfo).GetRelationsAsSource()
 
-          If (Not hasReference OrElse result.Query.Options.Scope = ReferenceAnalysisScope.Model) Then
+          If (Not hasReference OrElse result.Query.Options.Scope = ReferenceAnalysisScope.Global) Then
 
             ' The check is on the exact runtime type, so subclasses of a listed type do not match.
             If (manageableRelationTypes.Contains(relation.ToResource.GetType)) Then

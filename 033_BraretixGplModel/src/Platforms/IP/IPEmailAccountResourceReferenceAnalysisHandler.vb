@@ -15,7 +15,7 @@ Public Class IPEmailAccountResourceReferenceAnalysisHandler : Inherits ObjectRef
 
         For Each bacnetIPEmailRecipient In notificationClassResource.EmailRecipients.Value
           ' Outside Model scope only the first matching recipient is recorded.
-          If (Not hasReference OrElse result.Query.Options.Scope = ReferenceAnalysisScope.Model) Then
+          If (Not hasReference OrElse result.Query.Options.Scope = ReferenceAnalysisScope.Global) Then
             ' AccountNumber counts from 1 while Index counts from 0. The account with Index 2
             ' matches recipients with AccountNumber 3.
             If (bacnetIPEmailRecipient.AccountNumber.Value = CType(referenceable, IPEmailAccountResource).Index + 1) Then

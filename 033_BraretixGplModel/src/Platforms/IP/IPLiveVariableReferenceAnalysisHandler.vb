@@ -16,14 +16,14 @@ Namespace Platforms.IP
         For Each liveVariable As LiveBacnetVariable In analyzer.Project.VariableManager.GetVariables(Of LiveBacnetVariable)()
           ' Outside project scope the first match is enough. Later variables are still iterated,
           ' but nothing more is added.
-          If Not isAnalysisSuccessful OrElse result.Query.Options.Scope = ReferenceAnalysisScope.Project Then
+          If Not isAnalysisSuccessful OrElse result.Query.Options.Scope = ReferenceAnalysisScope.Global Then
             ' Only variables aimed at the local device can point at this controller's own objects.
             If liveVariable.Target.Value.UseLocalDevice.Value Then
               ' Object type and instance must both match, as a BACnet object identifier.
               Dim identifier As New ObjectIdentifier(liveVariable.Target.Value.ObjectType.Value, liveVariable.Target.Value.ObjectInstance.Value)
 
               For Each objectResource As BacnetIPObjectResource In ownershipRelationChildrenResources
-                If Not isAnalysisSuccessful OrElse result.Query.Options.Scope = ReferenceAnalysisScope.Project Then
+                If Not isAnalysisSuccessful OrElse result.Query.Options.Scope = ReferenceAnalysisScope.Global Then
                   If objectResource.GetObjectIdentifier() = identifier Then
                     result.References(referenceable).Add(New IPLiveVariableReferenceInfo(referenceable, objectResource, liveVariable))
                     isAnalysisSuccessful = True

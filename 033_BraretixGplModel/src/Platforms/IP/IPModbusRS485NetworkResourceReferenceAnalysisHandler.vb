@@ -13,7 +13,7 @@ Public Class IPModbusRS485NetworkResourceReferenceAnalysisHandler : Inherits Obj
       For Each resource In network.ResourceManager.GetResources(Of IPModbusDeviceResource)(True)
 
         ' Outside Model scope the search stops recording after the first bound device.
-        If (Not hasReference OrElse result.Query.Options.Scope = ReferenceAnalysisScope.Model) Then
+        If (Not hasReference OrElse result.Query.Options.Scope = ReferenceAnalysisScope.Global) Then
 
           ' AttachedNetwork counts from 1 while Index counts from 0. The network with Index 0
           ' matches AttachedNetwork 1.

@@ -15,7 +15,7 @@ Namespace Platforms.IP
         For Each networkinValueResource As Configuration.IP.BacnetIPNetworkValueResource In analyzer.Project.ResourceManager.GetResources(Of Configuration.IP.BacnetIPNetworkValueResource)(True)
           ' Outside project scope nothing is added after the first match. Project scope collects
           ' every reference.
-          If Not isAnalysisSuccessful OrElse result.Query.Options.Scope = ReferenceAnalysisScope.Project Then
+          If Not isAnalysisSuccessful OrElse result.Query.Options.Scope = ReferenceAnalysisScope.Global Then
             ' Network values aimed at another device cannot address these local objects, so they
             ' are skipped.
             If networkinValueResource.IsUsingLocalDevice Then
@@ -23,7 +23,7 @@ Namespace Platforms.IP
               Dim identifier As New ObjectIdentifier(networkinValueResource.Target.Value.ObjectType.Value, networkinValueResource.Target.Value.ObjectInstance.Value)
 
               For Each objectResource As BacnetIPObjectResource In ownershipRelationChildrenResources
-                If Not isAnalysisSuccessful OrElse result.Query.Options.Scope = ReferenceAnalysisScope.Project Then
+                If Not isAnalysisSuccessful OrElse result.Query.Options.Scope = ReferenceAnalysisScope.Global Then
                   If objectResource.GetObjectIdentifier() = identifier Then
                     result.References(referenceable).Add(New IPNetworkValueResourceReferenceInfo(referenceable, objectResource, networkinValueResource))
                     isAnalysisSuccessful = True

@@ -12,7 +12,7 @@ Namespace Platforms.IP
         For Each alarmProvider As IBacnetIPAlarmProvider In alarmProviders
           ' Outside project scope the first matching alarm is enough. Project scope records all of
           ' them.
-          If Not isAnalysisSuccessful OrElse result.Query.Options.Scope = ReferenceAnalysisScope.Project Then
+          If Not isAnalysisSuccessful OrElse result.Query.Options.Scope = ReferenceAnalysisScope.Global Then
             ' Providers with no alarm property or no alarm value are skipped. The notification
             ' class is compared to Index directly, with no one-based offset.
             If alarmProvider.AlarmProperty IsNot Nothing AndAlso alarmProvider.AlarmProperty.Value IsNot Nothing AndAlso alarmProvider.AlarmProperty.Value.NotificationClass.Value = CType(referenceable, BacnetIPNotificationClassResource).Index Then

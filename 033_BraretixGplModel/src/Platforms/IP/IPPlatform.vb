@@ -60,7 +60,7 @@ Namespace Platforms.IP
         ''' </summary>
         Protected m_DateOfLastStateRefresh As System.DateTime
         Private m_DeviceTemplate As DeviceTemplate
-        Protected m_CurrentRefreshStateTask As Task
+        Protected m_CurrentRefreshStateTask As System.Threading.Tasks.Task
         Private m_Logger As Logger = LogManager.GetLogger(LoggerNameProvider.Platform + ".IP")
 
 #End Region
@@ -88,7 +88,7 @@ Namespace Platforms.IP
                 ' Refresh requests are throttled to one per DeviceStateRefreshThrottleInterval
                 ' milliseconds. The refresh runs in the background, so the value returned below
                 ' reflects the last completed refresh, not the one just started.
-                If DateTime.Now.Subtract(m_DateOfLastStateRefresh).TotalMilliseconds > DeviceStateRefreshThrottleInterval Then
+                If Date.Now.Subtract(m_DateOfLastStateRefresh).TotalMilliseconds > DeviceStateRefreshThrottleInterval Then
 
                     ' Only one refresh task exists at a time. A completed task is disposed before
                     ' a new one replaces it, and a task still running suppresses a new one even
@@ -98,7 +98,7 @@ Namespace Platforms.IP
                             m_CurrentRefreshStateTask.Dispose()
                         End If
 
-                        m_CurrentRefreshStateTask = Task.Run(
+                        m_CurrentRefreshStateTask = System.Threading.Tasks.Task.Run(
                             Sub()
                                 ' The database information is refreshed first so that its Online
                                 ' flag is current when the next check decides whether to query
@@ -118,7 +118,7 @@ Namespace Platforms.IP
                             End Sub)
                         ' The timestamp marks when the task was launched, not when it finished, so
                         ' the throttle interval counts from the start of the refresh.
-                        m_DateOfLastStateRefresh = DateTime.Now
+                        m_DateOfLastStateRefresh = Date.Now
                     End If
                 End If
 
@@ -132,7 +132,7 @@ Namespace Platforms.IP
                     Return False
                 ElseIf bacnetService IsNot Nothing Then
                     Select Case bacnetService.State
-                        Case BACnet.DeviceStatus.RequestFailed, BACnet.DeviceStatus.RequestTimedOut
+                        Case DeviceStatus.RequestFailed, DeviceStatus.RequestTimedOut
                             Return False
                         Case Else
                             Return True
@@ -656,7 +656,7 @@ Namespace Platforms.IP
             Dim t As Type
 
             Select Case identifier.ObjectType
-                Case BACnet.ObjectType.AnalogInput, BACnet.ObjectType.BinaryInput, BACnet.ObjectType.MultiStateInput
+                Case ObjectType.AnalogInput, ObjectType.BinaryInput, ObjectType.MultiStateInput
                     'Default resource type for hardware inputs
                     t = GetType(BacnetIPHardwareInputResource)
 
@@ -679,7 +679,7 @@ Namespace Platforms.IP
                         End Select
                     End If
 
-                Case BACnet.ObjectType.AnalogOutput, BACnet.ObjectType.BinaryOutput, BACnet.ObjectType.MultiStateOutput
+                Case ObjectType.AnalogOutput, ObjectType.BinaryOutput, ObjectType.MultiStateOutput
                     'Default resource type for hardware outputs
                     t = GetType(BacnetIPHardwareOutputResource)
 
@@ -699,7 +699,7 @@ Namespace Platforms.IP
                         End Select
                     End If
 
-                Case BACnet.ObjectType.AnalogValue
+                Case ObjectType.AnalogValue
                     t = GetType(BacnetIPAnalogValueResource)
 
                     ' Analog values beyond the regular analog value range are PID values. For
@@ -709,28 +709,28 @@ Namespace Platforms.IP
                         t = GetType(BacnetIPPidAnalogValueResource)
                     End If
 
-                Case BACnet.ObjectType.BinaryValue
+                Case ObjectType.BinaryValue
                     t = GetType(BacnetIPBinaryValueResource)
 
-                Case BACnet.ObjectType.MultiStateValue
+                Case ObjectType.MultiStateValue
                     t = GetType(BacnetIPMultiStateValueResource)
 
-                Case BACnet.ObjectType.Loop
+                Case ObjectType.Loop
                     t = GetType(BacnetIPPidResource)
 
-                Case BACnet.ObjectType.Calendar
+                Case ObjectType.Calendar
                     t = GetType(BacnetIPCalendarResource)
 
-                Case BACnet.ObjectType.Schedule
+                Case ObjectType.Schedule
                     t = GetType(BacnetIPScheduleResource)
 
-                Case BACnet.ObjectType.Device
+                Case ObjectType.Device
                     t = GetType(BacnetIPDeviceResource)
 
-                Case BACnet.ObjectType.NotificationClass
+                Case ObjectType.NotificationClass
                     t = GetType(BacnetIPNotificationClassResource)
 
-                Case BACnet.ObjectType.TrendLog
+                Case ObjectType.TrendLog
                     t = GetType(BacnetIPTrendLogResource)
                 Case Else
                     t = Nothing
@@ -1033,7 +1033,7 @@ Namespace Platforms.IP
             ' Unlike DeviceIsOnline, this refreshes synchronously and accepts only the Responsive
             ' state.
             Device.GetService(Of IBacnetService).RefreshState()
-            Return Device.GetService(Of IBacnetService).State = BACnet.DeviceStatus.Responsive
+            Return Device.GetService(Of IBacnetService).State = DeviceStatus.Responsive
         End Function
 
         Public Overrides Function IsDeviceReadyToDebug(ByVal compiler As IProjectCompiler) As Boolean
@@ -1150,7 +1150,7 @@ Namespace Platforms.IP
 
                 ' The device copy is loaded under the Device resolution mode so that its
                 ' references resolve against the device.
-                Using New ProjectResolutionContextInjectionScope(New ProjectResolutionContext(ProjectResolutionMode.Device))
+                Using New ProjectResolutionContextInjectionScope(New ProjectResolutionContext(ProjectResolutionMode.ImplictResolution))
                     projectData = ReadProjectDataFromDevice()
                     loadedProject = ReadProjectFromData(projectData)
                 End Using
@@ -1240,7 +1240,7 @@ Namespace Platforms.IP
             ' Any failure to read or parse the device project yields Nothing, which
             ' GetControllerSpecificDataStore treats as "no device project".
             Try
-                Using New ProjectResolutionContextInjectionScope(New ProjectResolutionContext(ProjectResolutionMode.Device))
+                Using New ProjectResolutionContextInjectionScope(New ProjectResolutionContext(ProjectResolutionMode.ImplictResolution))
                     deviceProject = ReadProjectFromData(projectData)
                 End Using
             Catch ex As Exception
@@ -1446,11 +1446,11 @@ Namespace Platforms.IP
 
         Private Function MapTimeBaseToBacnetIPTimerBaseTime(shapeTimeBase As TimeBase) As BacnetIPTimerBaseTime
             Select Case shapeTimeBase
-                Case TimeBase.Seconds
+                Case TimeBase.Second
                     Return BacnetIPTimerBaseTime.Seconds
-                Case TimeBase.Minutes
+                Case TimeBase.Minute
                     Return BacnetIPTimerBaseTime.Minutes
-                Case TimeBase.Hours
+                Case TimeBase.Hour
                     Return BacnetIPTimerBaseTime.Hours
                 Case Else
                     ' Shape time bases other than seconds, minutes and hours have no BACnet
@@ -1566,11 +1566,11 @@ Namespace Platforms.IP
 
             xmlChildNode = xmlNode.SelectSingleNode("ObjectType")
 
-            Dim parsedObjectType As BACnet.ObjectType
+            Dim parsedObjectType As ObjectType
 
             ' The object type is matched to the enum case-insensitively. Enum.TryParse also
             ' accepts numeric strings.
-            If xmlChildNode Is Nothing OrElse Not [Enum].TryParse(Of BACnet.ObjectType)(xmlChildNode.InnerText, True, parsedObjectType) Then
+            If xmlChildNode Is Nothing OrElse Not [Enum].TryParse(Of ObjectType)(xmlChildNode.InnerText, True, parsedObjectType) Then
                 Return False
             End If
 

@@ -42,7 +42,7 @@ Namespace Platforms.IP
                         ' After a hit, the remaining modules are searched only when the scope is
                         ' the whole project. A hit in the scene configuration therefore skips the
                         ' modules outside project scope.
-                        If Not found OrElse result.Query.Options.Scope = ReferenceAnalysisScope.Project Then
+                        If Not found OrElse result.Query.Options.Scope = ReferenceAnalysisScope.Global Then
                             If Me.IsResourceReferenced(analyzer.Project, ownedResources, resource.RegisterBindings, resultInfos) Then
                                 For Each bindingInfo In resultInfos
                                     result.References.Item(referenceable).Add(New IPSmartVueBindingInfoReferenceInfo(referenceable, bindingInfo.GetResourceFromObjectIdentifier(analyzer.Project.ResourceManager), bindingInfo, resource))
@@ -66,7 +66,7 @@ Namespace Platforms.IP
         Private Function IsResourceReferenced(project As Project, resources As List(Of ResourceUsageInfo), items As List(Of SmartVueBindingInfo), ByRef resultInfos As List(Of SmartVueBindingInfo)) As Boolean
             Dim found As Boolean = False
 
-            For Each Info In items
+            For Each Info As SmartVueBindingInfo In items
                 Dim objectResource = Info.GetResourceFromObjectIdentifier(project.ResourceManager)
 
                 ' Only identifiers that resolve to a ResourceUsageInfo can match. A Nothing result

@@ -39,7 +39,7 @@ Namespace Compilation.IP.Tasks
          Dim objectNames As New List(Of String)
          Dim bacnetResources As List(Of ResourceUsageInfo) = project.ResourceManager.GetResources(GetType(BacnetIPObjectResource), True)
 
-         For Each info In bacnetResources
+         For Each info As ResourceUsageInfo In bacnetResources
             ' The match is exact and case-sensitive. The first holder of a name is never reported,
             ' only later repeats: three resources named "A" give two errors.
             If objectNames.Contains(info.Name) Then

@@ -42,7 +42,7 @@ Namespace Compilation.IP.Tasks
          ' The message wording follows severity: "must" for Critical, "should" otherwise.
          Dim strLevel As String = If(Me.ErrorSeverity = ErrorSeverity.Critical, "must", "should")
 
-         For Each info In resources
+         For Each info As ResourceUsageInfo In resources
             Dim name As String = info.Name
 
             If Me.HasLeadingOrTrailingSpaces(name) Then

@@ -210,7 +210,7 @@ Namespace Platforms.IP.Rest
                 requestPath = requestPath & "start=" & minDate.ToString("O") & "&"
             End If
 
-            If maxDate < DateTime.MaxValue Then
+            If maxDate < Date.MaxValue Then
                 requestPath = requestPath & "stop=" & maxDate.ToString("O") & "&"
             End If
 

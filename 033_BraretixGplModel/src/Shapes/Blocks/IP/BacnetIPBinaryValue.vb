@@ -101,7 +101,7 @@ Namespace Shapes.Blocks.IP
 
          DirectCast(OutOutput, Port).Format = New BooleanFormat()
          DirectCast(InAlarmOutput, Port).Format = New BooleanFormat()
-         DirectCast(ElapsedActiveTimeOutput, Port).Format = New EngineeringUnitsFormat(UnitsManager.GetUnit(EngineeringUnits.SecondsElapsed))
+         DirectCast(ElapsedActiveTimeOutput, Port).Format = New EngineeringUnitsFormat(UnitsManager.GetUnit(EngineeringUnits.Seconds))
       End Sub
 
       Protected Sub New(ByVal info As System.Runtime.Serialization.SerializationInfo, ByVal context As System.Runtime.Serialization.StreamingContext)

@@ -35,7 +35,7 @@ Public Class BacnetIPCalendar
 
     Public Overrides ReadOnly Property Category() As BlockCategory
         Get
-            Return BlockCategory.Control
+            Return BlockCategory.Time
         End Get
     End Property
 

@@ -409,7 +409,7 @@ Namespace Shapes.Blocks.IP
         End Property
         Public Overrides ReadOnly Property Category As BlockCategory
             Get
-                Return BlockCategory.IO_Mapping
+                Return BlockCategory.Input
             End Get
         End Property
     End Class
@@ -497,7 +497,7 @@ Namespace Shapes.Blocks.IP
 
         Public Overrides ReadOnly Property Category As BlockCategory
             Get
-                Return BlockCategory.User_Feedback
+                Return BlockCategory.General
             End Get
         End Property
 #End Region

@@ -200,7 +200,7 @@ Namespace Shapes.Blocks.IP
 
         Public Overrides ReadOnly Property Category As BlockCategory
             Get
-                Return BlockCategory.OutputHardware
+                Return BlockCategory.Output
             End Get
         End Property
 
@@ -429,10 +429,10 @@ Namespace Shapes.Blocks.IP
                         ' Percent.
                         Case EngineeringUnits.Percent
                             If OutputResource.SignalType.Value = BacnetIPOutputSignalType.Analog0To20Milliamps Then
-                                OverridePotentiometerOutput.Format = New EngineeringUnitsFormat(UnitsManager.GetUnit(EngineeringUnits.Milliamps))
+                                OverridePotentiometerOutput.Format = New EngineeringUnitsFormat(UnitsManager.GetUnit(EngineeringUnits.Milliamperes))
                             End If
 
-                        Case EngineeringUnits.Milliamps
+                        Case EngineeringUnits.Milliamperes
                             If OutputResource.SignalType.Value <> BacnetIPOutputSignalType.Analog0To20Milliamps Then
                                 OverridePotentiometerOutput.Format = New EngineeringUnitsFormat(UnitsManager.GetUnit(EngineeringUnits.Percent))
                             End If

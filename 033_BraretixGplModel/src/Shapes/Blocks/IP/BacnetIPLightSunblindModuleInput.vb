@@ -48,7 +48,7 @@ Namespace Shapes.Blocks.IP
 
     Public Overrides ReadOnly Property Category() As BlockCategory
       Get
-        Return BlockCategory.Inputs
+        Return BlockCategory.Input
       End Get
     End Property
 

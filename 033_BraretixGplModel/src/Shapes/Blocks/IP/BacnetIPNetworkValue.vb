@@ -55,7 +55,7 @@ Namespace Shapes.Blocks.IP
 
     Public Overrides ReadOnly Property Category As BlockCategory
       Get
-        Return BlockCategory.Bacnet
+        Return BlockCategory.Variable
       End Get
     End Property
 

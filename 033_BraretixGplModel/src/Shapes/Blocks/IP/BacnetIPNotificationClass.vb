@@ -54,7 +54,7 @@ Namespace Shapes.Blocks.IP
 
         Public Overrides ReadOnly Property Category() As BlockCategory
             Get
-                Return BlockCategory.IO
+                Return BlockCategory.General
             End Get
         End Property
 

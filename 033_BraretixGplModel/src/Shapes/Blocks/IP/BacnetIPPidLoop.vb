@@ -101,7 +101,7 @@ Namespace Shapes.Blocks.IP
 
     Public Overrides ReadOnly Property Category As BlockCategory
       Get
-        Return BlockCategory.Iot
+        Return BlockCategory.General
       End Get
     End Property
 

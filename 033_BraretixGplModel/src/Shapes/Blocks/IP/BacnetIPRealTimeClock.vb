@@ -36,7 +36,7 @@ Namespace Shapes.Blocks.IP
 		''' </summary>
 		Public Overrides ReadOnly Property Category() As BlockCategory
 			Get
-				Return BlockCategory.IO_IP
+				Return BlockCategory.Time
 			End Get
 		End Property
 

@@ -36,7 +36,7 @@ Public Class BacnetIPSchedule
 
     Public Overrides ReadOnly Property Category() As BlockCategory
         Get
-            Return BlockCategory.Control
+            Return BlockCategory.Time
         End Get
     End Property
 

@@ -43,8 +43,8 @@ Namespace Shapes.Blocks.IP
 
             ' Translation is in percent, rotation in degrees and runtime in minutes. Feedback
             ' ports use the same unit as their command port.
-            DirectCast(Me.OutputPorts("Translation"), OutputPort).Format = New EngineeringUnitsFormat(EngineeringUnits.nuPercent)
-            DirectCast(Me.OutputPorts("TranslationFeedback"), OutputPort).Format = New EngineeringUnitsFormat(EngineeringUnits.nuPercent)
+            DirectCast(Me.OutputPorts("Translation"), OutputPort).Format = New EngineeringUnitsFormat(EngineeringUnits.Percent)
+            DirectCast(Me.OutputPorts("TranslationFeedback"), OutputPort).Format = New EngineeringUnitsFormat(EngineeringUnits.Percent)
             DirectCast(Me.OutputPorts("TranslationOutOfService"), OutputPort).Format = New BooleanFormat()
             DirectCast(Me.OutputPorts("TranslationFault"), OutputPort).Format = New BooleanFormat()
             ' Enumeration formats come from the shared manager by key, so reliability and priority
@@ -52,8 +52,8 @@ Namespace Shapes.Blocks.IP
             DirectCast(Me.OutputPorts("TranslationReliability"), OutputPort).Format = GeneralEnumerationManager.Instance.GetEnumerationFormat("Bacnet.Standard.Reliability")
             DirectCast(Me.OutputPorts("TranslationPriority"), OutputPort).Format = GeneralEnumerationManager.Instance.GetEnumerationFormat("Bacnet.Standard.Priority")
 
-            DirectCast(Me.OutputPorts("Rotation"), OutputPort).Format = New EngineeringUnitsFormat(EngineeringUnits.nuDegree)
-            DirectCast(Me.OutputPorts("RotationFeedback"), OutputPort).Format = New EngineeringUnitsFormat(EngineeringUnits.nuDegree)
+            DirectCast(Me.OutputPorts("Rotation"), OutputPort).Format = New EngineeringUnitsFormat(EngineeringUnits.DegreesAngular)
+            DirectCast(Me.OutputPorts("RotationFeedback"), OutputPort).Format = New EngineeringUnitsFormat(EngineeringUnits.DegreesAngular)
             DirectCast(Me.OutputPorts("RotationOutOfService"), OutputPort).Format = New BooleanFormat()
             DirectCast(Me.OutputPorts("RotationFault"), OutputPort).Format = New BooleanFormat()
             DirectCast(Me.OutputPorts("RotationReliability"), OutputPort).Format = GeneralEnumerationManager.Instance.GetEnumerationFormat("Bacnet.Standard.Reliability")
@@ -63,7 +63,7 @@ Namespace Shapes.Blocks.IP
             ' SMI reliability uses its own controller enumeration, not the standard reliability
             ' list used by the translation and rotation ports.
             DirectCast(Me.OutputPorts("SmiReliability"), OutputPort).Format = GeneralEnumerationManager.Instance.GetEnumerationFormat("Bacnet.Controllers.SmiReliability")
-            DirectCast(Me.OutputPorts("Runtime"), OutputPort).Format = New EngineeringUnitsFormat(EngineeringUnits.nuMinutes)
+            DirectCast(Me.OutputPorts("Runtime"), OutputPort).Format = New EngineeringUnitsFormat(EngineeringUnits.Minutes)
         End Sub
 
         ''' <summary>
@@ -108,7 +108,7 @@ Namespace Shapes.Blocks.IP
         ''' </summary>
         Public Overrides ReadOnly Property Category As BlockCategory
             Get
-                Return BlockCategory.IP
+                Return BlockCategory.Output
             End Get
         End Property
 

@@ -38,7 +38,7 @@ Public Class BacnetIPTimer
 
     Public Overrides ReadOnly Property Category() As BlockCategory
         Get
-            Return BlockCategory.Control
+            Return BlockCategory.Time
         End Get
     End Property
 

@@ -27,7 +27,7 @@ Namespace Shapes.Blocks.IP
 
         Public Overrides ReadOnly Property Category() As BlockCategory
             Get
-                Return BlockCategory.Transducers
+                Return BlockCategory.VAV
             End Get
         End Property
 
@@ -156,7 +156,7 @@ Namespace Shapes.Blocks.IP
 
         Public Overrides ReadOnly Property Category() As BlockCategory
             Get
-                Return BlockCategory.Transducers
+                Return BlockCategory.VAV
             End Get
         End Property
 

@@ -166,8 +166,8 @@ Namespace Shapes.Blocks.IP
             CreatePorts()
 
             Width = 156
-            DamperFeedbackOutput.Format = New EngineeringUnitsFormat(EngineeringUnits.GpPercent)
-            DamperCmdOutput.Format = New EngineeringUnitsFormat(EngineeringUnits.GpPercent)
+            DamperFeedbackOutput.Format = New EngineeringUnitsFormat(EngineeringUnits.Percent)
+            DamperCmdOutput.Format = New EngineeringUnitsFormat(EngineeringUnits.Percent)
             OpeningOutput.Format = New BooleanFormat()
             ClosingOutput.Format = New BooleanFormat()
             ' The priority output uses the same BACnet priority enumeration whose level the input

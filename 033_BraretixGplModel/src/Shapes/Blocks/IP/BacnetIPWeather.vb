@@ -30,7 +30,7 @@ Namespace Shapes.Blocks.IP
 
         Public Overrides ReadOnly Property Category As BlockCategory
             Get
-                Return BlockCategory.Weather
+                Return BlockCategory.Time
             End Get
         End Property
 
@@ -304,8 +304,8 @@ Namespace Shapes.Blocks.IP
 
             ' Humidity, PrecipitationChance, Summary and WindDirection get no unit conversion and
             ' are never switched by ChangeMeasurementSystem.
-            HumidityOutput.Format = New EngineeringUnitsFormat(EngineeringUnits.PartsPerHundredCm3)
-            PrecipitationChanceOutput.Format = New EngineeringUnitsFormat(EngineeringUnits.GpPercent)
+            HumidityOutput.Format = New EngineeringUnitsFormat(EngineeringUnits.PercentRelativeHumidity)
+            PrecipitationChanceOutput.Format = New EngineeringUnitsFormat(EngineeringUnits.Percent)
             SummaryOutput.Format = CustomEnumerations.GeneralEnumerationManager.Instance.GetEnumerationFormat("Bacnet.Standard.WeatherState")
             WindDirectionOutput.Format = CustomEnumerations.GeneralEnumerationManager.Instance.GetEnumerationFormat("Bacnet.Standard.WindDirection")
 
@@ -317,7 +317,7 @@ Namespace Shapes.Blocks.IP
 
             Next
 
-            DayInput.Configuration.DependencyOnly = True
+            CType(DayInput.Configuration, InputPortConfiguration).DependencyOnly = True
 
             ' The date, sunrise, sunset and last-update outputs are created but hidden. They keep
             ' their Day dependency and stay reachable through the properties above.
@@ -364,7 +364,7 @@ Namespace Shapes.Blocks.IP
             ChangePortMeasurementSystem(WindSpeedOutput, newSystem, CType(If(newSystem = MeasurementSystem.Metric, EngineeringUnits.MetersPerSecond, EngineeringUnits.MilesPerHour), EngineeringUnits))
             ChangePortMeasurementSystem(WindGustOutput, newSystem, CType(If(newSystem = MeasurementSystem.Metric, EngineeringUnits.MetersPerSecond, EngineeringUnits.MilesPerHour), EngineeringUnits))
             ChangePortMeasurementSystem(WindChillOutput, newSystem, CType(If(newSystem = MeasurementSystem.Metric, EngineeringUnits.DegreeCelsius, EngineeringUnits.DegreeFahrenheit), EngineeringUnits))
-            ChangePortMeasurementSystem(PressureOutput, newSystem, CType(If(newSystem = MeasurementSystem.Metric, EngineeringUnits.Pascals, EngineeringUnits.InchesOfMercury), EngineeringUnits))
+            ChangePortMeasurementSystem(PressureOutput, newSystem, CType(If(newSystem = MeasurementSystem.Metric, EngineeringUnits.Pascals, EngineeringUnits.PressureInchesOfMercury), EngineeringUnits))
             ChangePortMeasurementSystem(DewPointOutput, newSystem, CType(If(newSystem = MeasurementSystem.Metric, EngineeringUnits.DegreeCelsius, EngineeringUnits.DegreeFahrenheit), EngineeringUnits))
         End Sub
 

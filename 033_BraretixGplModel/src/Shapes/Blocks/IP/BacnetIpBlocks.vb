@@ -28,7 +28,7 @@ Namespace Shapes.Blocks.IP
 
 		Public Overrides ReadOnly Property Category() As BlockCategory
 			Get
-				Return BlockCategory.SpecialsController
+				Return BlockCategory.Generics
 			End Get
 		End Property
 
@@ -288,8 +288,8 @@ Namespace Shapes.Blocks.IP
 
 			' Number is marked dependency-only with offset -1. Every other input and every output
 			' below lists it as a dependency.
-			NumberInput.Configuration.DependencyOnly = True
-			NumberInput.Configuration.DependencyOffsetValue = -1
+			CType(NumberInput.Configuration, InputPortConfiguration).DependencyOnly = True
+			CType(NumberInput.Configuration, InputPortConfiguration).DependencyOffsetValue = -1
 			InputInput.Configuration.InputDependencies.Add(NumberInput)
 			SetpointInput.Configuration.InputDependencies.Add(NumberInput)
 			FeedbackInput.Configuration.InputDependencies.Add(NumberInput)
@@ -393,7 +393,7 @@ Namespace Shapes.Blocks.IP
 
 		Public Overrides ReadOnly Property Category() As BlockCategory
 			Get
-				Return BlockCategory.SpecialsController
+				Return BlockCategory.Generics
 			End Get
 		End Property
 
@@ -467,10 +467,10 @@ Namespace Shapes.Blocks.IP
 
 			OutputPorts.Add(New OutputPort(Me, "Output", PortType.Analog))
 
-			NumberInput.Configuration.DependencyOnly = True
-			NumberInput.Configuration.DependencyOffsetValue = -1
+			CType(NumberInput.Configuration, InputPortConfiguration).DependencyOnly = True
+			CType(NumberInput.Configuration, InputPortConfiguration).DependencyOffsetValue = -1
 			' InitValue is dependency-only like Number, but it has no offset set.
-			InitValueInput.Configuration.DependencyOnly = True
+			CType(InitValueInput.Configuration, InputPortConfiguration).DependencyOnly = True
 
 
 
@@ -547,7 +547,7 @@ Namespace Shapes.Blocks.IP
 
 		Public Overrides ReadOnly Property Category() As BlockCategory
 			Get
-				Return BlockCategory.SpecialsController
+				Return BlockCategory.Generics
 			End Get
 		End Property
 
@@ -653,9 +653,9 @@ Namespace Shapes.Blocks.IP
 			OutputPorts.Add(New OutputPort(Me, "Update", PortType.Analog))
 
 			' Number and Priority are both dependency-only, but only Number gets the -1 offset.
-			NumberInput.Configuration.DependencyOnly = True
-			PriorityInput.Configuration.DependencyOnly = True
-			NumberInput.Configuration.DependencyOffsetValue = -1
+			CType(NumberInput.Configuration, InputPortConfiguration).DependencyOnly = True
+			CType(PriorityInput.Configuration, InputPortConfiguration).DependencyOnly = True
+			CType(NumberInput.Configuration, InputPortConfiguration).DependencyOffsetValue = -1
 
 			InputInput.Configuration.InputDependencies.Add(NumberInput)
 			' Input depends on Priority as well as Number. Trigger and TriggerTrendLog depend only

@@ -17,7 +17,7 @@ Namespace Shapes.Blocks.IP
         End Property
 
         Protected Overrides Function InternalGetImage() As Image
-            Return GetBlockImage(NameOf(AnalogValue))
+            Return GetBlockImage(NameOf(Network.Data.Bacnet.AnalogValue))
         End Function
 
         'Even though changing these ports with show conflicts, we do not want the ports accessible

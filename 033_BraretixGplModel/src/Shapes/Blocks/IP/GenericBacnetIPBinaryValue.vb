@@ -20,7 +20,7 @@ Namespace Shapes.Blocks.IP
         End Property
 
         Protected Overrides Function InternalGetImage() As Image
-            Return GetBlockImage(NameOf(BinaryValue))
+            Return GetBlockImage(NameOf(Network.Data.Bacnet.BinaryValue))
         End Function
 
 #Region "Document Definition"
@@ -115,7 +115,7 @@ Namespace Shapes.Blocks.IP
             ' SubstituteStringValue lookup.
             If e.Port Is Me.OutputOutput AndAlso
                TypeOf (Me.OutputOutput.Format) Is EnumFormat Then
-                CType(Me.OutputOutput.Format, EnumFormat).LookupMethod = EnumLookupMethod.SubstituteStringValue
+                CType(Me.OutputOutput.Format, EnumFormat).LookupMethod = EnumLookupMethod.ByMemberIndex
             End If
         End Sub
 

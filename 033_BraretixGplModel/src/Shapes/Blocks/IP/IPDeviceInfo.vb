@@ -35,7 +35,7 @@ Namespace Shapes.Blocks.IP
 
         Public Overrides ReadOnly Property Category() As BlockCategory
             Get
-                Return BlockCategory.IO
+                Return BlockCategory.General
             End Get
         End Property
 
@@ -135,7 +135,7 @@ Namespace Shapes.Blocks.IP
             Me.CreatePorts()
 
             ' Scan time is displayed in milliseconds.
-            Me.ScanTimeOutput.Format = New EngineeringUnitsFormat(EngineeringUnits.TimeMiliseconds)
+            Me.ScanTimeOutput.Format = New EngineeringUnitsFormat(EngineeringUnits.Milliseconds)
         End Sub
 
         ''' <summary>

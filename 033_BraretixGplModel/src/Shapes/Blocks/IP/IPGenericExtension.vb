@@ -43,7 +43,7 @@ Namespace Shapes.Blocks.IP
 
         Public Overrides ReadOnly Property Category As BlockCategory
             Get
-                Return BlockCategory.Extensions
+                Return BlockCategory.Variable
             End Get
         End Property
 
@@ -296,7 +296,7 @@ Namespace Shapes.Blocks.IP
                     port.Configuration.UnitConversion.ChangeMeasurementSystem(newSystem)
                 End If
                 Dim format As New EngineeringUnitsFormat(unit)
-                If Me.MeasurementSystem = MeasurementSystem.MeasurementSystem_US Then
+                If Me.MeasurementSystem = MeasurementSystem.US Then
                     port.Format = New EngineeringUnitsFormat(format.Units.Group.BaseUsUnit)
                 Else
                     port.Format = format
@@ -316,7 +316,7 @@ Namespace Shapes.Blocks.IP
                 If Me.Project IsNot Nothing Then
                     Return Me.Project.MeasurementSystem
                 Else
-                    Return MeasurementSystem.MeasurementSystem_Undefined
+                    Return MeasurementSystem.Unknown
                 End If
             End Get
             Set(value As MeasurementSystem)

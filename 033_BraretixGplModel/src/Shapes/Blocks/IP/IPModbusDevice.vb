@@ -57,7 +57,7 @@ Namespace Shapes.Blocks.IP
 
         Public Overrides ReadOnly Property Category() As BlockCategory
             Get
-                Return BlockCategory.External
+                Return BlockCategory.Variable
             End Get
         End Property
 

@@ -23,7 +23,7 @@ Namespace Shapes.Blocks.IP
 
         Public Overrides ReadOnly Property Category() As Shapes.Blocks.BlockCategory
             Get
-                Return BlockCategory.IPModules
+                Return BlockCategory.Generics
             End Get
         End Property
 
@@ -183,7 +183,7 @@ Namespace Shapes.Blocks.IP
 
             ' Priority defaults to 16, and that default is tied to the Input port through
             ' ConditionalLinkedPorts.
-            Me.PriorityInput.DefaultValue = New Shapes.DefaultValueInfo(16)
+            Me.PriorityInput.DefaultValue = New DefaultValueInfo(16)
             Me.PriorityInput.DefaultValue.ConditionalLinkedPorts.Add(Me.InputInput)
 
             ' This must run after every output port is added. The loop only covers ports already
@@ -235,7 +235,7 @@ Namespace Shapes.Blocks.IP
         End Property
 
         Protected Overrides Function InternalGetImage() As System.Drawing.Image
-            Return Shapes.Shape.GetBlockImage("SmartSensorInput")
+            Return GetBlockImage("SmartSensorInput")
         End Function
 
 #Region "Ports"
@@ -299,8 +299,8 @@ Namespace Shapes.Blocks.IP
         Private Sub CreatePorts()
             ' These are Boolean memory-element ports named Input and Output, matching the lookups
             ' in the port properties.
-            MyBase.CreateMemoryElementInput("Input", Shapes.PortDataTypes.Boolean, False)
-            MyBase.CreateMemoryElementOutput("Output", Shapes.PortDataTypes.Boolean)
+            MyBase.CreateMemoryElementInput("Input", Compilation.IP.IPMemoryElement.SmartVueCondition, False)
+            MyBase.CreateMemoryElementOutput("Output", Compilation.IP.IPMemoryElement.SmartVueCondition)
         End Sub
 
         ''' <summary>
@@ -347,7 +347,7 @@ Namespace Shapes.Blocks.IP
         End Property
 
         Protected Overrides Function InternalGetImage() As System.Drawing.Image
-            Return Shapes.Shape.GetBlockImage("SmartSensorInput")
+            Return GetBlockImage("SmartSensorInput")
         End Function
 
 #Region "Ports"
@@ -419,9 +419,9 @@ Namespace Shapes.Blocks.IP
 
         Private Sub CreatePorts()
             ' The value ports carry Value data, while Update carries Digital data.
-            MyBase.CreateMemoryElementInput("Input", Shapes.PortDataTypes.Value, False)
-            MyBase.CreateMemoryElementOutput("Output", Shapes.PortDataTypes.Value)
-            MyBase.CreateMemoryElementOutput("Update", Shapes.PortDataTypes.Digital)
+            MyBase.CreateMemoryElementInput("Input", Compilation.IP.IPMemoryElement.SmartVueRegister, False)
+            MyBase.CreateMemoryElementOutput("Output", Compilation.IP.IPMemoryElement.SmartVueRegister)
+            MyBase.CreateMemoryElementOutput("Update", Compilation.IP.IPMemoryElement.SmartVueRegisterUpdate)
         End Sub
 
         ''' <summary>
@@ -483,7 +483,7 @@ Namespace Shapes.Blocks.IP
 
         Public Overrides ReadOnly Property Category() As Shapes.Blocks.BlockCategory
             Get
-                Return BlockCategory.Outputs
+                Return BlockCategory.Output
             End Get
         End Property
 
@@ -698,10 +698,10 @@ Namespace Shapes.Blocks.IP
             ' Both sides use the same override switch enumeration and a percentage unit for the
             ' potentiometer.
             Me.OpenOverrideSwitch.Format = CustomEnumerations.GeneralEnumerationManager.Instance.GetEnumerationFormat("Bacnet.Controllers.OverrideSwitch")
-            Me.OpenOverridePotentiometer.Format = New Shapes.Formats.EngineeringUnitsFormat(Network.Data.Units.UnitsManager.GetUnit(Network.Data.Units.EngineeringUnits.Percentage))
+            Me.OpenOverridePotentiometer.Format = New EngineeringUnitsFormat(Network.Data.Units.UnitsManager.GetUnit(Network.Data.Units.EngineeringUnits.Percentage))
             Me.OpenEffectiveOutput.Format = New Shapes.Blocks.BooleanFormat()
             Me.CloseOverrideSwitch.Format = CustomEnumerations.GeneralEnumerationManager.Instance.GetEnumerationFormat("Bacnet.Controllers.OverrideSwitch")
-            Me.CloseOverridePotentiometer.Format = New Shapes.Formats.EngineeringUnitsFormat(Network.Data.Units.UnitsManager.GetUnit(Network.Data.Units.EngineeringUnits.Percentage))
+            Me.CloseOverridePotentiometer.Format = New EngineeringUnitsFormat(Network.Data.Units.UnitsManager.GetUnit(Network.Data.Units.EngineeringUnits.Percentage))
             Me.CloseEffectiveOutput.Format = New Shapes.Blocks.BooleanFormat()
 
             Me.OpenPriorityOutput.Format = CustomEnumerations.GeneralEnumerationManager.Instance.GetEnumerationFormat("Bacnet.Standard.Priority")
@@ -757,7 +757,7 @@ Namespace Shapes.Blocks.IP
 
             ' Priority defaults to 16, and that default is tied to the Position input through
             ' ConditionalLinkedPorts.
-            Me.PriorityInput.DefaultValue = New Shapes.DefaultValueInfo(16)
+            Me.PriorityInput.DefaultValue = New DefaultValueInfo(16)
             Me.PriorityInput.DefaultValue.ConditionalLinkedPorts.Add(Me.PositionInput)
 
             ' Position is the block's primary output.

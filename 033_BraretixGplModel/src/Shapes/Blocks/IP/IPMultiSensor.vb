@@ -35,7 +35,7 @@ Namespace Shapes.Blocks.IP
             Me.SensorSpaceTempReliabilityOutput.Format = GeneralEnumerationManager.Instance().GetEnumerationFormat("Bacnet.Standard.Reliability")
             Me.SensorSpaceTempOutOfServiceOutput.Format = New BooleanFormat()
             Me.SensorSpaceTempFaultOutput.Format = New BooleanFormat()
-            Me.SensorLuxLevelOutput.Format = New EngineeringUnitsFormat(UnitsManager.GetUnit(EngineeringUnits.LIGHTING_LUX))
+            Me.SensorLuxLevelOutput.Format = New EngineeringUnitsFormat(UnitsManager.GetUnit(EngineeringUnits.Luxes))
             Me.SensorLuxLevelReliabilityOutput.Format = GeneralEnumerationManager.Instance().GetEnumerationFormat("Bacnet.Standard.Reliability")
             Me.SensorLuxLevelOutOfServiceOutput.Format = New BooleanFormat()
             Me.SensorLuxLevelFaultOutput.Format = New BooleanFormat()
@@ -304,7 +304,7 @@ Namespace Shapes.Blocks.IP
 
         Public Overrides ReadOnly Property Category() As BlockCategory
             Get
-                Return BlockCategory.Resources
+                Return BlockCategory.SmartSensor
             End Get
         End Property
 #End Region
@@ -491,12 +491,12 @@ Namespace Shapes.Blocks.IP
                 ' Only an Imperial project gets Fahrenheit; every other measurement system falls
                 ' to Celsius. Only the two space temperatures change. RemoteSetpoint gets no unit
                 ' format here.
-                If resource.Project.MeasurementSystem = MeasurementSystem.Imperial Then
-                    Me.SensorSpaceTempOutput.Format = New EngineeringUnitsFormat(UnitsManager.GetUnit(EngineeringUnits.TEMPERATURE_DEG_FAHRENHEIT))
-                    Me.RemoteSpaceTempOutput.Format = New EngineeringUnitsFormat(UnitsManager.GetUnit(EngineeringUnits.TEMPERATURE_DEG_FAHRENHEIT))
+                If resource.Project.MeasurementSystem = MeasurementSystem.US Then
+                    Me.SensorSpaceTempOutput.Format = New EngineeringUnitsFormat(UnitsManager.GetUnit(EngineeringUnits.DegreesFahrenheit))
+                    Me.RemoteSpaceTempOutput.Format = New EngineeringUnitsFormat(UnitsManager.GetUnit(EngineeringUnits.DegreesFahrenheit))
                 Else
-                    Me.SensorSpaceTempOutput.Format = New EngineeringUnitsFormat(UnitsManager.GetUnit(EngineeringUnits.TEMPERATURE_DEG_CELSIUS))
-                    Me.RemoteSpaceTempOutput.Format = New EngineeringUnitsFormat(UnitsManager.GetUnit(EngineeringUnits.TEMPERATURE_DEG_CELSIUS))
+                    Me.SensorSpaceTempOutput.Format = New EngineeringUnitsFormat(UnitsManager.GetUnit(EngineeringUnits.DegreesCelsius))
+                    Me.RemoteSpaceTempOutput.Format = New EngineeringUnitsFormat(UnitsManager.GetUnit(EngineeringUnits.DegreesCelsius))
                 End If
             End If
         End Sub

@@ -58,7 +58,7 @@ Namespace Shapes.Blocks.IP
         ''' </value>
         Public Overrides ReadOnly Property Category As BlockCategory
             Get
-                Return BlockCategory.SmartVue
+                Return BlockCategory.SmartSensor
             End Get
         End Property
 
@@ -469,7 +469,7 @@ Namespace Shapes.Blocks.IP
         ''' </value>
         Public Overrides ReadOnly Property Category As BlockCategory
             Get
-                Return BlockCategory.SmartVue
+                Return BlockCategory.SmartSensor
             End Get
         End Property
 

@@ -64,7 +64,7 @@ Namespace Shapes.Blocks.IP
 
         Public Overrides ReadOnly Property Category() As BlockCategory
             Get
-                Return BlockCategory.SmartVue
+                Return BlockCategory.SmartSensor
             End Get
         End Property
 
@@ -510,9 +510,9 @@ Namespace Shapes.Blocks.IP
             ' Any system other than Metric, including Unknown, gives Fahrenheit. This is the only
             ' place SpaceTempOutput gets a format, so it has none until UpdateContent runs.
             If (CType(resource, ResourceUsageInfo).Project.MeasurementSystem = MeasurementSystem.Metric) Then
-                Me.SpaceTempOutput.Format = New EngineeringUnitsFormat(UnitsManager.GetUnit(EngineeringUnits.DegreesCelsiusStep))
+                Me.SpaceTempOutput.Format = New EngineeringUnitsFormat(UnitsManager.GetUnit(EngineeringUnits.DegreesCelsius))
             Else
-                Me.SpaceTempOutput.Format = New EngineeringUnitsFormat(UnitsManager.GetUnit(EngineeringUnits.DegreesFahrenheitStep))
+                Me.SpaceTempOutput.Format = New EngineeringUnitsFormat(UnitsManager.GetUnit(EngineeringUnits.DegreesFahrenheit))
             End If
             ' Only the main output's visibility follows support. The status ports below only
             ' change program-only state, so they keep the hidden state set in CreatePorts.

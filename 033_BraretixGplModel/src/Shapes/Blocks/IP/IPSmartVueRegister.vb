@@ -74,7 +74,7 @@ Namespace Shapes.Blocks.IP
 		''' <returns>A <see cref="BlockCategory"/> enumerated value representing the category of this Block.</returns>
 		Public Overrides ReadOnly Property Category() As BlockCategory
 			Get
-				Return BlockCategory.SmartVue
+				Return BlockCategory.SmartSensor
 			End Get
 		End Property
 
@@ -433,7 +433,7 @@ Namespace Shapes.Blocks.IP
 		''' <returns>A <see cref="BlockCategory"/> enumerated value representing the category of this Block.</returns>
 		Public Overrides ReadOnly Property Category() As BlockCategory
 			Get
-				Return BlockCategory.SmartVue
+				Return BlockCategory.SmartSensor
 			End Get
 		End Property
 

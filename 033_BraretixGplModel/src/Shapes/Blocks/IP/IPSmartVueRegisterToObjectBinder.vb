@@ -34,7 +34,7 @@ Namespace Shapes.Blocks.IP
 		''' </summary>
 		Public Overrides ReadOnly Property Category() As BlockCategory
 			Get
-				Return BlockCategory.GlobalLogic
+				Return BlockCategory.General
 			End Get
 		End Property
 
@@ -367,11 +367,11 @@ Namespace Shapes.Blocks.IP
 
 			' The block named "Write Register" always writes RegisterValue at the packed register
 			' index, whatever MemoryElement is set to.
-			objectWriter.MemoryElement = IPMemoryElement.RegisterValue
+			objectWriter.MemoryElement = IPMemoryElement.SmartVueRegister
 			objectWriter.Bounds = New Rectangle(672, 132, 204, 72)
 			objectWriter.Name = "Write Register"
 
-			registerValueReader.MemoryElement = IPMemoryElement.RegisterUpdateLatch
+			registerValueReader.MemoryElement = IPMemoryElement.SmartVueRegisterUpdate
 			registerValueReader.Bounds = New Rectangle(192, 312, 180, 48)
 			registerValueReader.Name = "Read Register Update"
 
@@ -444,7 +444,7 @@ Namespace Shapes.Blocks.IP
 			m_WritePriorityConstant.Bounds = New Rectangle(84, 144, 96, 12)
 			objectIndexReaderIndex.Bounds = New Rectangle(84, 132, 96, 12)
 			objectIndexReaderIndex.Description = "ObjectNumber"
-			objectValue.MemoryElement = IPMemoryElement.RegisterValue
+			objectValue.MemoryElement = IPMemoryElement.SmartVueRegister
 			objectValue.Bounds = New Rectangle(216, 168, 180, 48)
 			objectValue.Name = "Read Register"
 			registerIndex.Bounds = New Rectangle(84, 192, 96, 12)

@@ -80,8 +80,8 @@ Public Class GenericBacnetIPHardwareInput : Inherits Block : Implements IGeneric
 
         ' Number is the port that every other input, including AlarmValue, and every output depend
         ' on.
-        Me.NumberInput.Configuration.DependencyOnly = True
-        Me.NumberInput.Configuration.DependencyOffsetValue = -1
+        CType(Me.NumberInput.Configuration, InputPortConfiguration).DependencyOnly = True
+        CType(Me.NumberInput.Configuration, InputPortConfiguration).DependencyOffsetValue = -1
 
         Me.ClrPulseInput.Configuration.InputDependencies.Add(Me.NumberInput)
         Me.TriggerBroadcastInput.Configuration.InputDependencies.Add(Me.NumberInput)
@@ -160,7 +160,7 @@ Public Class GenericBacnetIPHardwareInput : Inherits Block : Implements IGeneric
 
     Public Overrides ReadOnly Property Category As BlockCategory
         Get
-            Return BlockCategory.Hardware
+            Return BlockCategory.Generics
         End Get
     End Property
 
@@ -356,11 +356,11 @@ Public Class GenericBacnetIPHardwareOutput : Inherits Block : Implements IGeneri
         Me.OutputPorts.Add(New OutputPort(Me, "ElapsedActiveTime", PortType.Configuration))
         Me.OutputPorts.Add(New OutputPort(Me, "ChangeOfStateCount", PortType.Configuration))
 
-        Me.NumberInput.Configuration.DependencyOnly = True
+        CType(Me.NumberInput.Configuration, InputPortConfiguration).DependencyOnly = True
         ' Priority is dependency-only like Number, but only Input and OnFor depend on it. Every
         ' other input depends on Number alone.
-        Me.PriorityInput.Configuration.DependencyOnly = True
-        Me.NumberInput.Configuration.DependencyOffsetValue = -1
+        CType(Me.PriorityInput.Configuration, InputPortConfiguration).DependencyOnly = True
+        CType(Me.NumberInput.Configuration, InputPortConfiguration).DependencyOffsetValue = -1
 
         Me.InputInput.Configuration.InputDependencies.Add(Me.NumberInput)
         Me.InputInput.Configuration.InputDependencies.Add(Me.PriorityInput)
@@ -458,7 +458,7 @@ Public Class GenericBacnetIPHardwareOutput : Inherits Block : Implements IGeneri
 
     Public Overrides ReadOnly Property Category As BlockCategory
         Get
-            Return BlockCategory.Hardware
+            Return BlockCategory.Generics
         End Get
     End Property
 
@@ -690,9 +690,9 @@ Public Class GenericBacnetIPMultiStateValue : Inherits GenericBacnetIPValueObjec
             ' types is treated as BooleanFormat. Any other format is left as it was set.
             Select Case True
                 Case TypeOf Me.OutputOutput.Format Is BooleanFormat
-                    CType(Me.OutputOutput.Format, BooleanFormat).LookupMethod = EnumLookupMethod.ByIndex
+                    CType(Me.OutputOutput.Format, BooleanFormat).LookupMethod = EnumLookupMethod.ByMemberIndex
                 Case TypeOf Me.OutputOutput.Format Is EnumFormat
-                    CType(Me.OutputOutput.Format, EnumFormat).LookupMethod = EnumLookupMethod.ByIndex
+                    CType(Me.OutputOutput.Format, EnumFormat).LookupMethod = EnumLookupMethod.ByMemberIndex
             End Select
         End If
     End Sub
