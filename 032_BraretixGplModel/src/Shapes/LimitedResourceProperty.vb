@@ -20,6 +20,9 @@ Namespace Shapes
     Public Class LimitedResourceProperty
         Inherits IntegerProperty
 
+        ''' <summary> Name of the property holding a block's resource index. </summary>
+        Public Const LimitedResourceIndexPropertyName As String = "Index"
+
         Private m_ResourceType As Type
         Private m_Enabled As Boolean
         Private m_MustBeUnique As Boolean

@@ -77,6 +77,8 @@ Namespace Shapes.Blocks
     Property Format() As PortFormat
     ReadOnly Property IsPrimary() As Boolean
     ReadOnly Property Configuration() As PortConfiguration
+    ''' <summary> Id of the device point a port stands for, or -1 when the port is found by its name. </summary>
+    ReadOnly Property DisambiguationIndex() As Integer
 
 #End Region
 

@@ -252,6 +252,16 @@ Namespace Shapes.Blocks
         'Used for code inheritance same name property
         <Browsable(False)> MustOverride ReadOnly Property Configuration As PortConfiguration Implements IPort.Configuration
 
+        ''' <summary>
+        ''' No port carries a device point id, so callers find the point by the port's name.
+        ''' </summary>
+        <Browsable(False)>
+        Public ReadOnly Property DisambiguationIndex As Integer Implements IPort.DisambiguationIndex
+            Get
+                Return -1
+            End Get
+        End Property
+
 #End Region
 
 #Region " Constructor "

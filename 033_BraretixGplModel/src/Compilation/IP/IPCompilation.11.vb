@@ -30,41 +30,41 @@ Namespace Compilation.IP
                         Case port Is hwOutput.InputInput
                             ' Input and OnFor use the priority variant of the write; the other
                             ' writes here do not.
-                            m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PopDeviceWithPriority, "Write the Input value.", New LiteralParameter(BACnetRegisterValue.Input, 2)))
+                            m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PopDeviceWithPriority, "Write the Input value.", New LiteralParameter(IPMemoryElement.HardwareOutput, 2)))
                         Case port Is hwOutput.OnForInput
-                            m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PopDeviceWithPriority, "Write the OnFor value.", New LiteralParameter(BACnetRegisterValue.OnFor, 2)))
+                            m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PopDeviceWithPriority, "Write the OnFor value.", New LiteralParameter(IPMemoryElement.HardwareOutputOnFor, 2)))
                         ' AlarmValue and Feedback both write the AlarmValue register, so either
                         ' connected port ends up in the same register.
                         Case port Is hwOutput.AlarmValueInput, port Is hwOutput.FeedbackInput
-                            m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PopDevice, "Write the AlarmValue Input", New LiteralParameter(BACnetRegisterValue.AlarmValue, 2)))
+                            m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PopDevice, "Write the AlarmValue Input", New LiteralParameter(IPMemoryElement.HardwareOutputAlarmValue, 2)))
                         Case port Is hwOutput.TriggerBroadcastInput
-                            m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PopDevice, "Writes the hardware output value broadcast trigger", New LiteralParameter(BACnetRegisterValue.TriggerHardwareOutputBroadcast, 2)))
+                            m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PopDevice, "Writes the hardware output value broadcast trigger", New LiteralParameter(IPMemoryElement.HardwareOutputValueTriggerBroadcast, 2)))
                         Case port Is hwOutput.ResetElapsedActiveTimeInput
-                            m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PopDevice, "Writes the hardware output reset elapsed active time trigger", New LiteralParameter(BACnetRegisterValue.HardwareOutputResetElapsedActiveTime, 2)))
+                            m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PopDevice, "Writes the hardware output reset elapsed active time trigger", New LiteralParameter(IPMemoryElement.HardwareOutputResetElapsedActiveTime, 2)))
                         Case port Is hwOutput.ResetChangeOfStateCountInput
-                            m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PopDevice, "Writes the hardware output reset change of state count trigger", New LiteralParameter(BACnetRegisterValue.HardwareOutputResetChangeOfStateCount, 2)))
+                            m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PopDevice, "Writes the hardware output reset change of state count trigger", New LiteralParameter(IPMemoryElement.HardwareOutputResetChangeOfStateCount, 2)))
                         Case port Is hwOutput.TriggerTrendLogInput
                             ' The trend log offset is looked up by resource type, so this block
                             ' passes the hardware output resource type and the PID loop passes its
                             ' own.
                             GenrateGenericTriggerTrendLogInstructions(node, port, BacnetIPTrendLogResource.GetResourceTrendLogOffset(GetType(BacnetIPHardwareOutputResource)))
                         Case port Is hwOutput.AlarmInhibitInput
-                            m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PopDevice, "Writes the hardware output alarm inhibit", New LiteralParameter(BACnetRegisterValue.HardwareOutputAlarmInhibit, 2)))
+                            m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PopDevice, "Writes the hardware output alarm inhibit", New LiteralParameter(IPMemoryElement.HardwareOutputAlarmInhibit, 2)))
                     End Select
                 ' Any mode other than Input is treated as a read here, unlike the PID loop, which
                 ' only reads in Output mode.
                 Case Else
                     Select Case True
                         Case port Is hwOutput.OutputOutput
-                            m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the Output value.", New LiteralParameter(BACnetRegisterValue.Output, 2)))
+                            m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the Output value.", New LiteralParameter(IPMemoryElement.HardwareOutput, 2)))
                         Case port Is hwOutput.TimeLeftOutput
-                            m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the TimeLeft value.", New LiteralParameter(BACnetRegisterValue.TimeLeft, 2)))
+                            m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the TimeLeft value.", New LiteralParameter(IPMemoryElement.HardwareOutputTimeLeft, 2)))
                         Case port Is hwOutput.OutOfServiceOutput
                             ' Status bits are read in three steps: push the StatusFlags, push the
                             ' shift count on top, shift, then AND with 1. The flags must be pushed
                             ' before the count. Out of service is bit 3. With flags 10 (binary
                             ' 1010), 10 >> 3 = 1 and 1 And 1 = 1.
-                            m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the StatusFlags of the Hardware Output", New LiteralParameter(BACnetRegisterValue.StatusFlags, 2)))
+                            m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the StatusFlags of the Hardware Output", New LiteralParameter(IPMemoryElement.HardwareOutputFlag, 2)))
                             ' The count is pushed as data and is not read from the device, so it
                             ' is fixed at compile time.
                             m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushData, "Push " & 3 & " to specify the number of bits to shift.", New IPDataParameter(3)))
@@ -74,36 +74,36 @@ Namespace Compilation.IP
                             m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushData, "Push 1 to mask the bit.", New IPDataParameter(1)))
                             m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.BitwiseAnd, "Mask the bit."))
                         Case port Is hwOutput.ReliabilityOutput
-                            m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the Reliability of the Hardware Output", New LiteralParameter(BACnetRegisterValue.Reliability, 2)))
+                            m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the Reliability of the Hardware Output", New LiteralParameter(IPMemoryElement.HardwareOutputReliability, 2)))
                         Case port Is hwOutput.FaultOutput
                             ' Fault is bit 1. With flags 10 (binary 1010), 10 >> 1 = 5 and 5 And 1
                             ' = 1.
-                            m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the StatusFlags of the Hardware Output", New LiteralParameter(BACnetRegisterValue.StatusFlags, 2)))
+                            m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the StatusFlags of the Hardware Output", New LiteralParameter(IPMemoryElement.HardwareOutputFlag, 2)))
                             m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushData, "Push " & 1 & " to specify the number of bits to shift.", New IPDataParameter(1)))
                             m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.BitShiftRight, "Shift the flags to read the Fault"))
                             m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushData, "Push 1 to mask the bit.", New IPDataParameter(1)))
                             m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.BitwiseAnd, "Mask the bit."))
                         Case port Is hwOutput.PriorityOutput
-                            m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the Priority value.", New LiteralParameter(BACnetRegisterValue.Priority, 2)))
+                            m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the Priority value.", New LiteralParameter(IPMemoryElement.HardwareOutputPriorityOverride, 2)))
                         Case port Is hwOutput.OverrideSwitchOutput
-                            m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the override switch", New LiteralParameter(BACnetRegisterValue.OverrideSwitch, 2)))
+                            m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the override switch", New LiteralParameter(IPMemoryElement.HardwareOutputOverrideSwitch, 2)))
                         Case port Is hwOutput.OverridePotentiometerOutput
-                            m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the override potentiometer", New LiteralParameter(BACnetRegisterValue.OverridePotentiometer, 2)))
+                            m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the override potentiometer", New LiteralParameter(IPMemoryElement.HardwareOutputOverrideValue, 2)))
                         Case port Is hwOutput.EffectiveOutputOutput
-                            m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the effective output value", New LiteralParameter(BACnetRegisterValue.EffectiveOutput, 2)))
+                            m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the effective output value", New LiteralParameter(IPMemoryElement.HardwareOutputEffectiveValue, 2)))
                         Case port Is hwOutput.InAlarmOutput
                             ' InAlarm is bit 0. The shift by 0 leaves the flags unchanged, so the
                             ' mask alone selects the bit. With flags 10 (binary 1010), 10 And 1 =
                             ' 0.
-                            m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the StatusFlags of the Hardware Output", New LiteralParameter(BACnetRegisterValue.StatusFlags, 2)))
+                            m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the StatusFlags of the Hardware Output", New LiteralParameter(IPMemoryElement.HardwareOutputFlag, 2)))
                             m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushData, "Push " & 0 & " to specify the number of bits to shift.", New IPDataParameter(0)))
                             m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.BitShiftRight, "Shift the flags to read the InAlarm"))
                             m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushData, "Push 1 to mask the bit.", New IPDataParameter(1)))
                             m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.BitwiseAnd, "Mask the bit."))
                         Case port Is hwOutput.ElapsedActiveTimeOutput
-                            m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the elapsed active time of the Hardware Output", New LiteralParameter(BACnetRegisterValue.HardwareOutputElapsedActiveTime, 2)))
+                            m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the elapsed active time of the Hardware Output", New LiteralParameter(IPMemoryElement.HardwareOutputElapsedActiveTime, 2)))
                         Case port Is hwOutput.ChangeOfStateCountOutput
-                            m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the change of state count of the Hardware Output", New LiteralParameter(BACnetRegisterValue.HardwareOutputChangeOfStateCount, 2)))
+                            m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the change of state count of the Hardware Output", New LiteralParameter(IPMemoryElement.HardwareOutputChangeOfStateCount, 2)))
                     End Select
             End Select
         End Sub
@@ -121,16 +121,16 @@ Namespace Compilation.IP
                             ' The Position input and the Position output both use the
                             ' InputReference register, so a read returns the last value written
                             ' through this port.
-                            m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PopDeviceWithPriority, "Write the Position value.", New LiteralParameter(BACnetRegisterValue.InputReference, 2)))
+                            m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PopDeviceWithPriority, "Write the Position value.", New LiteralParameter(IPMemoryElement.HardwareOutputFloatingPosition, 2)))
                     End Select
                 Case Else
                     Select Case True
                         Case port Is hwOutput.PositionOutput
-                            m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the Position value.", New LiteralParameter(BACnetRegisterValue.InputReference, 2)))
+                            m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the Position value.", New LiteralParameter(IPMemoryElement.HardwareOutputFloatingPosition, 2)))
                         Case port Is hwOutput.CloseStateOutput
-                            m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the Close state.", New LiteralParameter(BACnetRegisterValue.ClosedFlag, 2)))
+                            m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the Close state.", New LiteralParameter(IPMemoryElement.HardwareOutputFloatingCloseState, 2)))
                         Case port Is hwOutput.OpenStateOutput
-                            m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the Open state.", New LiteralParameter(BACnetRegisterValue.OpenFlag, 2)))
+                            m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the Open state.", New LiteralParameter(IPMemoryElement.HardwareOutputFloatingOpenState, 2)))
                     End Select
             End Select
         End Sub
@@ -162,11 +162,11 @@ Namespace Compilation.IP
                             ' and writes around it.
                             m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.SetTimerValue, "Set value of timer"))
                         Case port Is timer.InputInput
-                            m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PopDevice, "Enable value of timer", New LiteralParameter(BACnetRegisterValue.TimerEnable, 2)))
+                            m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PopDevice, "Enable value of timer", New LiteralParameter(IPMemoryElement.TimerEnable, 2)))
                     End Select
                 Case Else
                     If port Is timer.OutputOutput Then
-                        m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read value of timer", New LiteralParameter(BACnetRegisterValue.TimerAction, 2)))
+                        m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read value of timer", New LiteralParameter(IPMemoryElement.Timer, 2)))
                     End If
             End Select
         End Sub

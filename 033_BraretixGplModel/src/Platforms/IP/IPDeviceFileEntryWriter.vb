@@ -109,7 +109,7 @@ Public Class IPDeviceFileEntryWriter
 
     Dim dataLengthObjectId As New ObjectIdentifier(ObjectType.FILE, BacnetFileObjectIdentifier)
     ' Write file size property before writing device file.
-    bacService.WriteObjectProperty(dataLengthObjectId, PropertyIdentifier.FILE_SIZE, CUInt(compressedData.Length))
+    bacService.WriteObjectProperty(dataLengthObjectId, PropertyIdentifier.FileSize, CUInt(compressedData.Length))
 
     ' The file size written above must already match this data's length.
     bacService.WriteDeviceFile(BacnetFileObjectIdentifier, 0, True, compressedData)

@@ -429,7 +429,7 @@ Namespace Platforms.IP
             internalPointsResources.AddRange(currentProject.ResourceManager.GetResources(GetType(BacnetIPMultiStateValueResource), True))
 
             'Internal variable hardware inputs
-            internalPointsResources.AddRange(currentProject.ResourceManager.GetResources(Of BacnetIPHardwareInputResource)(False).Where(Function(res) res.SignalInterpretation.Value <> BacnetIPInputSignalType.Temperature))
+            internalPointsResources.AddRange(currentProject.ResourceManager.GetResources(Of BacnetIPHardwareInputResource)(False).Where(Function(res) res.SignalInterpretation.Value <> BacnetIPInputSignalInterpretation.Thermistor))
 
             'Internal variable hardware outputs
             internalPointsResources.AddRange(currentProject.ResourceManager.GetResources(Of BacnetIPHardwareOutputResource)(False).Where(Function(res) res.SignalType.Value <> BacnetIPOutputSignalType.ToggleOnOffImpulse))

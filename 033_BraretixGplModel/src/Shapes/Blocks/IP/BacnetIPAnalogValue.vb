@@ -22,7 +22,7 @@ Namespace Shapes.Blocks.IP
             If Me.Document IsNot Nothing AndAlso Me.IndexProperty.Resource IsNot Nothing Then
                Return CType(Me.IndexProperty.Resource, BacnetIPAnalogValueResource).GetDefaultNameToDisplay()
             Else
-               Return ConfigurationShapeManager.GetResourceDisplayName(GetType(BacnetIPAnalogValueResource))
+               Return Configuration.ResourceManager.GetResourceDisplayName(GetType(BacnetIPAnalogValueResource))
             End If
          End Get
       End Property

@@ -24,7 +24,7 @@ Namespace Shapes.Blocks.IP
             If Me.Document IsNot Nothing AndAlso Me.IndexProperty.Resource IsNot Nothing Then
                Return CType(Me.IndexProperty.Resource, BacnetIPBinaryValueResource).GetDefaultNameToDisplay()
             Else
-               Return ConfigurationShapeManager.GetResourceDisplayName(GetType(BacnetIPBinaryValueResource))
+               Return Configuration.ResourceManager.GetResourceDisplayName(GetType(BacnetIPBinaryValueResource))
             End If
          End Get
       End Property

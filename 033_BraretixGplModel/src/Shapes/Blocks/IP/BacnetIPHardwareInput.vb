@@ -239,7 +239,7 @@ Namespace Shapes.Blocks.IP
             ' other than None. For example, Pulse with a set mode exposes it, while Analog with
             ' any mode, or any signal with None, hides it from the editor.
             TriggerBroadcastInput.SetProgramOnly(
-                res.SignalInterpretation.Value = [BacnetIPInputSignalInterpretation].Analog OrElse
+                res.SignalInterpretation.Value = [BacnetIPInputSignalInterpretation].Linear OrElse
                 res.BroadcastMode.Value = BacnetIPNetworkValueBroadcastMode.None)
             TriggerTrendLogInput.SetProgramOnly(Not res.GenerateTrendLogProperty.Value)
             ' These four ports apply only to a BinaryInput object. Any other object type leaves

@@ -398,7 +398,7 @@ Namespace Shapes.Blocks.IP
         ' Both Dali ports follow this flag. They are usable only when the output type is Dali and
         ' return to program-only for any other type.
         Dim isDali As Boolean = lightOutput.OutputType.Value =
-          Configuration.Common.LightAndSunblindOutputType.Dali
+          Configuration.Common.LightAndSunblindOutputType.LightDALI
 
         DaliFaultOutput.SetProgramOnly(Not isDali)
 

@@ -42,7 +42,7 @@ Namespace Shapes.Blocks.IP
             If Me.Document IsNot Nothing AndAlso Me.IndexProperty.Resource IsNot Nothing Then
                Return CType(Me.IndexProperty.Resource, BacnetIPMultiStateValueResource).GetDefaultNameToDisplay()
             Else
-               Return ConfigurationShapeManager.GetResourceDisplayName(GetType(BacnetIPMultiStateValueResource))
+               Return Configuration.ResourceManager.GetResourceDisplayName(GetType(BacnetIPMultiStateValueResource))
             End If
          End Get
       End Property

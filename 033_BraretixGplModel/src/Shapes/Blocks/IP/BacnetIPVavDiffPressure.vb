@@ -353,7 +353,7 @@ Namespace Shapes.Blocks.IP
             '----------------------------------------------------------------------------
             '-----------------------Inner I.C KFactor_Calc---------------------------------------
             Dim SqrtDiv = New Blocks.Divide()
-            Dim OutResultNum4 = New Blocks.GenericBacnetIPAnalogValue()
+            Dim OutResultNum4 = New GenericBacnetIPAnalogValue()
             Dim SixteenNum4 = New Blocks.InternalConstantNumeric()
 
             'Link
@@ -384,7 +384,7 @@ Namespace Shapes.Blocks.IP
 
             '-----------------------Inner I.C Flow_CalibReset---------------------------------------
             Dim SixteenCalibNum4 = New Blocks.InternalConstantNumeric()
-            Dim OutResultCalibNum4 = New Blocks.GenericBacnetIPAnalogValue()
+            Dim OutResultCalibNum4 = New GenericBacnetIPAnalogValue()
             Dim SixteenCalibNum4Var = New Blocks.InternalConstantNumeric()
 
             'Link

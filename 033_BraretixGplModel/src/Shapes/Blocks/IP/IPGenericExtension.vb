@@ -167,7 +167,7 @@ Namespace Shapes.Blocks.IP
                         ' bitfield. Other registers give one port named after the register.
                         ' Direction is a flag set, so a register with both Input and Output gets a
                         ' same-named port on each side.
-                        If point.DataType = Configuration.Common.GenericExtensionRegisterDataType.Enum OrElse point.DataType = Configuration.Common.GenericExtensionRegisterDataType.Bitfield Then
+                        If point.DataType = Configuration.Common.GenericExtensionRegisterDataType.Bit OrElse point.DataType = Configuration.Common.GenericExtensionRegisterDataType.Update Then
                             'create a port per bitfield
                             For Each bitfield In point.Bitfields
                                 'create outputs
@@ -178,7 +178,7 @@ Namespace Shapes.Blocks.IP
                                 End If
                                 'create inputs
                                 If (point.Direction And Configuration.Common.GenericExtensionRegisterDirection.Input) > 0 Then
-                                    Dim port As New InputPort(Me, bitfield.Name, PortType.Number, False, Configuration.FieldUsage.General)
+                                    Dim port As New InputPort(Me, bitfield.Name, PortType.Number, False)
                                     InitializePort(port, bitfield)
                                     MyBase.InputPorts.Add(port)
                                 End If
@@ -192,7 +192,7 @@ Namespace Shapes.Blocks.IP
                             End If
                             'create inputs
                             If (point.Direction And Configuration.Common.GenericExtensionRegisterDirection.Input) > 0 Then
-                                Dim port As New InputPort(Me, point.Name, PortType.Number, False, Configuration.FieldUsage.General)
+                                Dim port As New InputPort(Me, point.Name, PortType.Number, False)
                                 InitializePort(port, point)
                                 MyBase.InputPorts.Add(port)
                             End If
@@ -256,7 +256,7 @@ Namespace Shapes.Blocks.IP
             Dim ext = Configuration.Common.GenericExtensionManager.GetGenericExtensionInfo(extensionI)
             If ext IsNot Nothing Then
                 For Each point In ext.GenericExtensionRegisterDataInfos
-                    If point.DataType = Configuration.Common.GenericExtensionRegisterDataType.Enum OrElse point.DataType = Configuration.Common.GenericExtensionRegisterDataType.Bitfield Then
+                    If point.DataType = Configuration.Common.GenericExtensionRegisterDataType.Bit OrElse point.DataType = Configuration.Common.GenericExtensionRegisterDataType.Update Then
                         'create a port per bitfield
                         For Each bitfield In point.Bitfields
                             If bitfield.SiUnit >= 0 Then

@@ -585,7 +585,7 @@ Namespace Shapes.Blocks.IP
 
         Private Sub UpdateMotionPorts(ByVal resource As IPSmartVueModuleResource)
             ' Motion support is read from the Sensor input type.
-            Dim motionSupported As Boolean = resource.SupportsInputType(SmartVueInputType.Sensor)
+            Dim motionSupported As Boolean = resource.SupportsInputType(SmartVueInputType.Motion)
             Dim alarmsSupported As Boolean = True
 
             Me.OccupancyOutput.SetProgramOnly(Not motionSupported)

@@ -44,7 +44,7 @@ Namespace Shapes.Blocks.IP
 							' block's Index is. Any other section, an unknown register name, or a
 							' missing resource manager or scene falls through to the numbered name
 							' below.
-							If (reg IsNot Nothing) AndAlso (reg.Section = SmartVueRegisterSection.Global) Then
+							If (reg IsNot Nothing) AndAlso (reg.Section = SmartVueRegisterSection.SharedRegisters) Then
 								ret = "Global ComSensor Value"
 								Return ret
 							End If
