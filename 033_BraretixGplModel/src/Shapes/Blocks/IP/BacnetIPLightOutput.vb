@@ -408,7 +408,7 @@ Namespace Shapes.Blocks.IP
         ' None. For example, a Dali output with mode None, or any non-Dali output, leaves it
         ' program-only even though CreatePorts makes it visible.
         ColorInput.SetProgramOnly(Not isDali OrElse
-                                  lightOutput.ColorManagement.Value = ColorManagementMode.None)
+                                  lightOutput.ColorManagement.Value = Configuration.Common.LightColorManagement.NoColor)
       End If
     End Sub
 
