@@ -499,7 +499,7 @@ Namespace Platforms.IP
             Dim stateText As Object = ""
             Dim ObjectUnit As Object = ""
             Dim object_Type As String = ""
-            If resourceObject.ObjectType = ObjectType.BacnetBinaryOutput Then
+            If resourceObject.ObjectType = ObjectType.BinaryOutput Then
                 object_Type = 4
                 stateText = If(StateTexts.IsSupportedFormat(resourceObject.ResourceFormat), String.Format("{0:0}", StateTexts.Add(resourceObject.ResourceFormat)), String.Empty)
 
@@ -603,7 +603,7 @@ Namespace Platforms.IP
             ' Any other object type falls through with object type 0 and empty limits, state text
             ' and unit.
             Select Case resourceObject.ObjectType
-                Case ObjectType.BacnetAnalogInput
+                Case ObjectType.AnalogInput
                     object_Type = 0
                     If resourceObject.AlarmEnabled Then
 
@@ -616,7 +616,7 @@ Namespace Platforms.IP
                     End If
                     ObjectUnit = CInt(resourceObject.ObjectUnit.Value)
 
-                Case ObjectType.BacnetBinaryInput
+                Case ObjectType.BinaryInput
                     object_Type = 3
                     StateText = If(StateTexts.IsSupportedFormat(resourceObject.ResourceFormat), String.Format("{0:0}", StateTexts.Add(resourceObject.ResourceFormat)), String.Empty)
 
@@ -658,7 +658,7 @@ Namespace Platforms.IP
             Dim ObjectUnit As Object = ""
 
             Select Case resourceObject.ObjectType
-                Case ObjectType.BacnetAnalogInput
+                Case ObjectType.AnalogInput
                     object_Type = 0
                     DefaultValue = String.Format("{0:0.0#####}", resourceObject.DefaultValue.Value)
                     If resourceObject.AlarmEnabled Then
@@ -672,7 +672,7 @@ Namespace Platforms.IP
                     End If
                     ObjectUnit = CInt(resourceObject.ObjectUnit.Value)
 
-                Case ObjectType.BacnetBinaryInput
+                Case ObjectType.BinaryInput
                     object_Type = 3
                     StateText = If(StateTexts.IsSupportedFormat(resourceObject.ResourceFormat), String.Format("{0:0}", StateTexts.Add(resourceObject.ResourceFormat)), String.Empty)
 
