@@ -23,7 +23,7 @@ Namespace Compilation.IP
 
       'The last instruction is an Output command
       ' insert the conversion before it...
-      If isOutput AndAlso Output.LastCodeInstruction.Code = IPInstructionCode.Push Then
+      If isOutput AndAlso Output.LastCodeInstruction.Code = IPInstructionCode.Move Then
         ' Inserting at Count - 1 places the conversion just before the trailing Output, so the
         ' converted value is the one written.
         Output.CodeInstructions.Insert(Output.CodeInstructions.Count - 1, conversion)
