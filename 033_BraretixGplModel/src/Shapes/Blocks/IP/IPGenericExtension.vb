@@ -43,7 +43,7 @@ Namespace Shapes.Blocks.IP
 
         Public Overrides ReadOnly Property Category As BlockCategory
             Get
-                Return BlockCategory.Extensions
+                Return BlockCategory.Variable
             End Get
         End Property
 
@@ -167,7 +167,7 @@ Namespace Shapes.Blocks.IP
                         ' bitfield. Other registers give one port named after the register.
                         ' Direction is a flag set, so a register with both Input and Output gets a
                         ' same-named port on each side.
-                        If point.DataType = Configuration.Common.GenericExtensionRegisterDataType.Enum OrElse point.DataType = Configuration.Common.GenericExtensionRegisterDataType.Bitfield Then
+                        If point.DataType = Configuration.Common.GenericExtensionRegisterDataType.Bit OrElse point.DataType = Configuration.Common.GenericExtensionRegisterDataType.Update Then
                             'create a port per bitfield
                             For Each bitfield In point.Bitfields
                                 'create outputs
@@ -178,7 +178,7 @@ Namespace Shapes.Blocks.IP
                                 End If
                                 'create inputs
                                 If (point.Direction And Configuration.Common.GenericExtensionRegisterDirection.Input) > 0 Then
-                                    Dim port As New InputPort(Me, bitfield.Name, PortType.Number, False, Configuration.FieldUsage.General)
+                                    Dim port As New InputPort(Me, bitfield.Name, PortType.Number, False)
                                     InitializePort(port, bitfield)
                                     MyBase.InputPorts.Add(port)
                                 End If
@@ -192,7 +192,7 @@ Namespace Shapes.Blocks.IP
                             End If
                             'create inputs
                             If (point.Direction And Configuration.Common.GenericExtensionRegisterDirection.Input) > 0 Then
-                                Dim port As New InputPort(Me, point.Name, PortType.Number, False, Configuration.FieldUsage.General)
+                                Dim port As New InputPort(Me, point.Name, PortType.Number, False)
                                 InitializePort(port, point)
                                 MyBase.InputPorts.Add(port)
                             End If
@@ -256,7 +256,7 @@ Namespace Shapes.Blocks.IP
             Dim ext = Configuration.Common.GenericExtensionManager.GetGenericExtensionInfo(extensionI)
             If ext IsNot Nothing Then
                 For Each point In ext.GenericExtensionRegisterDataInfos
-                    If point.DataType = Configuration.Common.GenericExtensionRegisterDataType.Enum OrElse point.DataType = Configuration.Common.GenericExtensionRegisterDataType.Bitfield Then
+                    If point.DataType = Configuration.Common.GenericExtensionRegisterDataType.Bit OrElse point.DataType = Configuration.Common.GenericExtensionRegisterDataType.Update Then
                         'create a port per bitfield
                         For Each bitfield In point.Bitfields
                             If bitfield.SiUnit >= 0 Then
@@ -296,7 +296,7 @@ Namespace Shapes.Blocks.IP
                     port.Configuration.UnitConversion.ChangeMeasurementSystem(newSystem)
                 End If
                 Dim format As New EngineeringUnitsFormat(unit)
-                If Me.MeasurementSystem = MeasurementSystem.MeasurementSystem_US Then
+                If Me.MeasurementSystem = MeasurementSystem.US Then
                     port.Format = New EngineeringUnitsFormat(format.Units.Group.BaseUsUnit)
                 Else
                     port.Format = format
@@ -316,7 +316,7 @@ Namespace Shapes.Blocks.IP
                 If Me.Project IsNot Nothing Then
                     Return Me.Project.MeasurementSystem
                 Else
-                    Return MeasurementSystem.MeasurementSystem_Undefined
+                    Return MeasurementSystem.Unknown
                 End If
             End Get
             Set(value As MeasurementSystem)
