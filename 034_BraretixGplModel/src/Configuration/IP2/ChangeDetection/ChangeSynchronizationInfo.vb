@@ -189,7 +189,7 @@ Namespace Configuration.IP2.ChangeDetection
         ''' </summary>
         Public Sub RemoveCompleted()
             SyncLock Me.SyncRoot
-                For Each item In Me
+                For Each item As ChangeSynchronizationInfo In Me
                     If item.Completed Then Me.Remove(item)
                 Next
             End SyncLock

@@ -91,7 +91,7 @@ Namespace Configuration.IP2.Synchronization
             Dim ci As SimpleBodyCreationInfo = DirectCast(request.Data.Body, SimpleBodyCreationInfo)
 
             Select Case ci.Encoding
-                Case BodyType.Json
+                Case BodyType.JsonString
                 Case Else
                     Return False
             End Select
@@ -179,7 +179,7 @@ Namespace Configuration.IP2.Synchronization
                 requestEntryIdMap.Add(request, i)
             Next
 
-            Dim result As New SimpleBodyCreationInfo(rootObject.ToString(), BodyType.Json)
+            Dim result As New SimpleBodyCreationInfo(rootObject.ToString(), BodyType.JsonString)
 
             Return result
         End Function
@@ -227,7 +227,7 @@ Namespace Configuration.IP2.Synchronization
             End If
 
             Select Case body.Encoding
-                Case BodyType.Json
+                Case BodyType.JsonString
                     ' The text is parsed again so the body is embedded as JSON rather than as a
                     ' quoted string. Invalid JSON throws here.
                     Dim jBody = JToken.Parse(body.Data.ToString())
@@ -429,7 +429,7 @@ Namespace Configuration.IP2.Synchronization
 
             If simpleBody IsNot Nothing Then
                 Select Case simpleBody.Encoding
-                    Case BodyType.Json
+                    Case BodyType.JsonString
                         headers.Add(key, "application/json")
 
                     ' Non-JSON simple bodies are rejected. A missing body adds no header at all.

@@ -46,7 +46,7 @@ Public Class IP2ConfigurationReadAnalyzer
         End Get
     End Property
 
-    Public ReadOnly Property Project As Project
+    Public ReadOnly Property Project As Project Implements IConfigurationAnalyzer.Project
         Get
             Return m_Project
         End Get
@@ -73,7 +73,7 @@ Public Class IP2ConfigurationReadAnalyzer
     ''' Loads every IIP2Resource of the project and fetches the device's configuration list in one
     ''' REST call, then analyzes both together.
     ''' </summary>
-    Public Sub AnalyzeConfiguration() Implements IConfigurationAnalyzer.AnalyzeConfiguration
+    Public Sub AnalyzeConfiguration() Implements IConfigurationReadAnalyzer.AnalyzeConfiguration
         Dim conResources As List(Of IIP2Resource) = Project.ResourceManager.GetResources(Of IIP2Resource)(True)
         Dim iGfxService As RestGfxService = Platform.Device.GetService(Of RestGfxService)()
         Dim gfxConfigurations As List(Of GfxServiceDeviceConfigurationInfo) = iGfxService.ReadConfigurations()

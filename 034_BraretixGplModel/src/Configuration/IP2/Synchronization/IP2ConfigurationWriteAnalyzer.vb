@@ -110,7 +110,7 @@ Namespace Configuration.IP2.Synchronization
             End Get
         End Property
 
-        Public ReadOnly Property Project As Project
+        Public ReadOnly Property Project As Project Implements IConfigurationAnalyzer.Project
             Get
                 Return Me.m_Project
             End Get
@@ -140,7 +140,7 @@ Namespace Configuration.IP2.Synchronization
         ''' <summary>
         ''' Analyzes configuration differences for all resources.
         ''' </summary>
-        Public Sub AnalyzeConfiguration() Implements IConfigurationAnalyzer.AnalyzeConfiguration
+        Public Sub AnalyzeConfiguration() Implements IConfigurationWriteAnalyzer.AnalyzeConfiguration
 
             ' Used only to log how long the comparison took.
             Dim start = DateTime.Now
@@ -299,7 +299,7 @@ Namespace Configuration.IP2.Synchronization
         ''' <summary>
         ''' Analyzes the code of the project.
         ''' </summary>
-        Public Sub AnalyzeProgramCode() Implements IProgramAnalyzer.AnalyzeProgramCode
+        Public Sub AnalyzeProgramCode() Implements IConfigurationWriteAnalyzer.AnalyzeProgramCode
             Me.ProgramWriteRequests.Clear()
 
             ' Compiles only when no output was given to the constructor or produced by an earlier

@@ -43,7 +43,7 @@ Namespace Configuration.IP2.Synchronization
             If Not request.Data.Headers.Count = 0 Then Return False
             If request.Data.Body IsNot Nothing Then
                 If TypeOf request.Data.Body IsNot SimpleBodyCreationInfo Then Return False
-                If CType(request.Data.Body, SimpleBodyCreationInfo).Encoding <> BodyType.JSON Then Return False
+                If CType(request.Data.Body, SimpleBodyCreationInfo).Encoding <> BodyType.JsonString Then Return False
             End If
             Return True
         End Function
@@ -144,7 +144,7 @@ Namespace Configuration.IP2.Synchronization
 
                 If simpleData IsNot Nothing Then
                     Select Case simpleData.Encoding
-                        Case BodyType.JSON
+                        Case BodyType.JsonString
                             ' The body must parse as a JSON object. An array, a scalar or invalid
                             ' JSON makes JObject.Parse throw.
                             bodyProperty.Value = JObject.Parse(simpleData.Data.ToString())
@@ -164,7 +164,7 @@ Namespace Configuration.IP2.Synchronization
             ' Add the array to the main object
             data.Add(referenceProperty)
 
-            Return New SimpleBodyCreationInfo(data.ToString(), BodyType.JSON)
+            Return New SimpleBodyCreationInfo(data.ToString(), BodyType.JsonString)
         End Function
 
 #End Region
@@ -203,7 +203,7 @@ Namespace Configuration.IP2.Synchronization
             Dim listOfIds As New JArray
             listOfIds.Add(New JValue(id))
             keysProperty.Value = listOfIds
-            Return New SimpleBodyCreationInfo(data.ToString(), BodyType.JSON)
+            Return New SimpleBodyCreationInfo(data.ToString(), BodyType.JsonString)
         End Function
 
         ''' <summary>

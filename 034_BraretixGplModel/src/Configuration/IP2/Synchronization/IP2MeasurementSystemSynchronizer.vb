@@ -140,7 +140,7 @@ Namespace Configuration.IP2.Synchronization
 		Public Shared Function CreateMeasurementSystemWriteRequestCreationInfo(measurementSystem As MeasurementSystem) As GenericRequestCreationInfo
 			Return New GenericRequestCreationInfo(Method.POST,
 												  2,
-												  MeasurementSystemURI) With {.Body = New SimpleBodyCreationInfo(FormatMeasurementSystemWriteRequestBody(measurementSystem), BodyType.Json)}
+												  MeasurementSystemURI) With {.Body = New SimpleBodyCreationInfo(FormatMeasurementSystemWriteRequestBody(measurementSystem), BodyType.JsonString)}
 		End Function
 
 		Private Shared Function FormatMeasurementSystemWriteRequestBody(measurementSystem As MeasurementSystem) As String
@@ -151,7 +151,7 @@ Namespace Configuration.IP2.Synchronization
 
 		Private Shared Function FormatMeasurementSystem(measurementSystem As MeasurementSystem) As String
 			Select Case measurementSystem
-				Case MeasurementSystem.Si
+				Case MeasurementSystem.Metric
 					Return "Si"
 				Case MeasurementSystem.Us
 					Return "Us"
@@ -167,7 +167,7 @@ Namespace Configuration.IP2.Synchronization
 				Case "US"
 					Return MeasurementSystem.Us
 				Case "SI"
-					Return MeasurementSystem.Si
+					Return MeasurementSystem.Metric
 				Case Else
 					Throw New ArgumentException($"Unknown '{text}' measurement system representation", NameOf(text))
 			End Select
