@@ -25,7 +25,7 @@ Public Class IP2MultiSensorObjectGfxConfigurationAnalyzer
         diffAnalyzer.Rules.Add(New JsonDiffFloatCompareRule(New JsonDiffRegExPath("\.cov-increment$"), NumericPrecisionAttribute.GetNumberOfDecimals(tmp.CovIncrement)))
 
         'resource.alarm
-        Dim bacnetIPAnalogAlarm As IP.BacnetIPAnalogAlarm = TryCast(tmp.Alarm.Value, IP.BacnetIPAnalogAlarm)
+        Dim bacnetIPAnalogAlarm As IP.BacnetIPAnalogAlarm = TryCast(tmp.AlarmProperty.Value, IP.BacnetIPAnalogAlarm)
 
         'braretix/ipci/io-objects/multi-sensor/resource:11xx1.alarm.high-limit
         diffAnalyzer.Rules.Add(New JsonDiffFloatCompareRule(New JsonDiffRegExPath("\.high-limit$"), NumericPrecisionAttribute.GetNumberOfDecimals(CType(bacnetIPAnalogAlarm?.HighLimit, ObjectProperty))))

@@ -50,7 +50,7 @@ Namespace Configuration.IP2.ChangeDetection
             diffAnalyzer.Rules.Add(New JsonDiffFloatCompareRule(New JsonDiffRegExPath("\.warm-up-time$"),
                                                                 NumericPrecisionAttribute.GetNumberOfDecimals(hardwareOutputResource.WarmUpTime)))
             ' ----> H alarm
-            Dim analogAlarm As BacnetIPAnalogAlarm = TryCast(hardwareOutputResource.Alarm.Value, BacnetIPAnalogAlarm)
+            Dim analogAlarm As BacnetIPAnalogAlarm = TryCast(hardwareOutputResource.AlarmProperty.Value, BacnetIPAnalogAlarm)
             diffAnalyzer.Rules.Add(New JsonDiffFloatCompareRule(New JsonDiffRegExPath("\.high-limit$"),
                                                                 NumericPrecisionAttribute.GetNumberOfDecimals(analogAlarm?.HighLimit)))
             diffAnalyzer.Rules.Add(New JsonDiffFloatCompareRule(New JsonDiffRegExPath("\.low-limit$"),
@@ -113,7 +113,7 @@ Namespace Configuration.IP2.ChangeDetection
                                                                 NumericPrecisionAttribute.GetNumberOfDecimals(hardwareInputResource.LookupTable.Value.Entries.Value(0).YValue)))
 
             ' ----> AC input alarms
-            Dim analogAlarm As BacnetIPAnalogAlarm = TryCast(hardwareInputResource.Alarm.Value, BacnetIPAnalogAlarm)
+            Dim analogAlarm As BacnetIPAnalogAlarm = TryCast(hardwareInputResource.AlarmProperty.Value, BacnetIPAnalogAlarm)
             diffAnalyzer.Rules.Add(New JsonDiffFloatCompareRule(New JsonDiffRegExPath("\.high-limit$"),
                                                                 NumericPrecisionAttribute.GetNumberOfDecimals(analogAlarm?.HighLimit)))
             diffAnalyzer.Rules.Add(New JsonDiffFloatCompareRule(New JsonDiffRegExPath("\.low-limit$"),
@@ -185,7 +185,7 @@ Namespace Configuration.IP2.ChangeDetection
                                                                 NumericPrecisionAttribute.GetNumberOfDecimals(analogValueResource.DefaultValue)))
 
             ' ----> alarm
-            Dim analogAlarm As BacnetIPAnalogAlarm = TryCast(analogValueResource.Alarm.Value, BacnetIPAnalogAlarm)
+            Dim analogAlarm As BacnetIPAnalogAlarm = TryCast(analogValueResource.AlarmProperty.Value, BacnetIPAnalogAlarm)
             diffAnalyzer.Rules.Add(New JsonDiffFloatCompareRule(New JsonDiffRegExPath("\.high-limit$"),
                                                                 NumericPrecisionAttribute.GetNumberOfDecimals(analogAlarm?.HighLimit)))
             diffAnalyzer.Rules.Add(New JsonDiffFloatCompareRule(New JsonDiffRegExPath("\.low-limit$"),

@@ -22,7 +22,7 @@ Namespace Configuration.IP2.ChangeDetection
 
             ' For an alarm of another type TryCast gives Nothing, and Nothing is then passed for
             ' all three limits. The rules are added regardless.
-            Dim ip2Alarm As BacnetIPAnalogAlarm = TryCast(iop2SVObjectResource.Alarm.Value, BacnetIPAnalogAlarm)
+            Dim ip2Alarm As BacnetIPAnalogAlarm = TryCast(iop2SVObjectResource.AlarmProperty.Value, BacnetIPAnalogAlarm)
             diffAnalyzer.Rules.Add(New JsonDiffFloatCompareRule(New JsonDiffRegExPath("\.high-limit$"), NumericPrecisionAttribute.GetNumberOfDecimals(ip2Alarm?.HighLimit)))
             diffAnalyzer.Rules.Add(New JsonDiffFloatCompareRule(New JsonDiffRegExPath("\.low-limit$"), NumericPrecisionAttribute.GetNumberOfDecimals(ip2Alarm?.LowLimit)))
             diffAnalyzer.Rules.Add(New JsonDiffFloatCompareRule(New JsonDiffRegExPath("\.deadband$"), NumericPrecisionAttribute.GetNumberOfDecimals(ip2Alarm?.DeadBand)))

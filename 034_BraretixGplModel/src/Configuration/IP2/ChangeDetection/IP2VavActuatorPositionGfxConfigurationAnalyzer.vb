@@ -59,7 +59,7 @@ Public Class IP2VavActuatorPositionGfxConfigurationAnalyzer
         diffAnalyzer.Rules.Add(New JsonDiffFloatCompareRule(New JsonDiffRegExPath("\.lookup-table\[\d+\]\.y$"), 4))
 
         'resource.alarm
-        Dim bacnetIPAnalogAlarm As IP.BacnetIPAnalogAlarm = TryCast(tmp.Alarm.Value, IP.BacnetIPAnalogAlarm)
+        Dim bacnetIPAnalogAlarm As IP.BacnetIPAnalogAlarm = TryCast(tmp.AlarmProperty.Value, IP.BacnetIPAnalogAlarm)
 
         'braretix/ipci/io-objects/vel-v-act-3p/resource:11xxx.alarm.high-limit
         diffAnalyzer.Rules.Add(New JsonDiffFloatCompareRule(New JsonDiffRegExPath("\.high-limit$"), NumericPrecisionAttribute.GetNumberOfDecimals(CType(bacnetIPAnalogAlarm?.HighLimit, ObjectProperty))))

@@ -62,7 +62,7 @@ Public Class IP2VavDiffPressureGfxConfigurationAnalyzer
         diffAnalyzer.Rules.Add(New JsonDiffFloatCompareRule(New JsonDiffRegExPath("\.lookup-table\[\d+\]\.y$"), 4))
 
         'resource.alarm
-        Dim bacnetIPAnalogAlarm As IP.BacnetIPAnalogAlarm = TryCast(tmp.Alarm.Value, IP.BacnetIPAnalogAlarm)
+        Dim bacnetIPAnalogAlarm As IP.BacnetIPAnalogAlarm = TryCast(tmp.AlarmProperty.Value, IP.BacnetIPAnalogAlarm)
 
         'braretix/ipci/io-objects/vel-v-diffpr/resource:11xxx.alarm.high-limit
         diffAnalyzer.Rules.Add(New JsonDiffFloatCompareRule(New JsonDiffRegExPath("\.high-limit$"), NumericPrecisionAttribute.GetNumberOfDecimals(CType(bacnetIPAnalogAlarm?.HighLimit, ObjectProperty))))

@@ -78,7 +78,7 @@ Namespace Configuration.IP2.Synchronization
             propertyAttributes.AddAttribute(resource.CovMinSendTime, New JsonVisibleAttribute(False))
             propertyAttributes.AddAttribute(resource.CovPeriod, New JsonVisibleAttribute(False))
             propertyAttributes.AddAttribute(resource.CovIncrement, New JsonVisibleAttribute(False))
-            propertyAttributes.AddAttribute(resource.Alarm, New JsonVisibleAttribute(False))
+            propertyAttributes.AddAttribute(resource.AlarmProperty, New JsonVisibleAttribute(False))
             propertyAttributes.AddAttribute(resource.ObjectName, New JsonPropertyNameAttribute("name"))
         End Sub
 
@@ -94,7 +94,7 @@ Namespace Configuration.IP2.Synchronization
             ' property name. Renaming either side breaks the key the controller receives.
             propertyAttributes.AddAttribute(resource.CovPeriod, New JsonPropertyNameAttribute("cov-max-send-time"))
             propertyAttributes.AddAttribute(resource.CovIncrement, New JsonPropertyNameAttribute("cov-increment"))
-            propertyAttributes.AddAttribute(resource.Alarm, New JsonPropertyNameAttribute("alarm"))
+            propertyAttributes.AddAttribute(resource.AlarmProperty, New JsonPropertyNameAttribute("alarm"))
         End Sub
     End Class
 
@@ -400,7 +400,7 @@ Namespace Configuration.IP2.Synchronization
             propertyAttributes.AddAttribute(resource.CovMinSendTime, New JsonVisibleAttribute(False))
             propertyAttributes.AddAttribute(resource.CovPeriod, New JsonVisibleAttribute(False))
             propertyAttributes.AddAttribute(resource.CovIncrement, New JsonVisibleAttribute(False))
-            propertyAttributes.AddAttribute(resource.Alarm, New JsonVisibleAttribute(False))
+            propertyAttributes.AddAttribute(resource.AlarmProperty, New JsonVisibleAttribute(False))
             propertyAttributes.AddAttribute(resource.ObjectName, New JsonPropertyNameAttribute("name"))
         End Sub
 
@@ -412,7 +412,7 @@ Namespace Configuration.IP2.Synchronization
             ' provider uses.
             propertyAttributes.AddAttribute(resource.CovPeriod, New JsonPropertyNameAttribute("cov-max-send-time"))
             propertyAttributes.AddAttribute(resource.CovIncrement, New JsonPropertyNameAttribute("cov-increment"))
-            propertyAttributes.AddAttribute(resource.Alarm, New JsonPropertyNameAttribute("alarm"))
+            propertyAttributes.AddAttribute(resource.AlarmProperty, New JsonPropertyNameAttribute("alarm"))
         End Sub
     End Class
 

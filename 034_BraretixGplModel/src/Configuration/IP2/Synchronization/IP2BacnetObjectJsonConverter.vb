@@ -75,7 +75,7 @@ Namespace Configuration.IP2.Synchronization
                 propertyAttributes.AddAttribute(resource.ObjectUnit, New JsonPropertyNameAttribute("units"))
                 propertyAttributes.AddAttribute(resource.DefaultValue, New JsonPropertyNameAttribute("default-value"))
 
-                propertyAttributes.AddAttribute(resource.Alarm, New JsonPropertyNameAttribute("alarm"))
+                propertyAttributes.AddAttribute(resource.AlarmProperty, New JsonPropertyNameAttribute("alarm"))
 
                 ' The enum map comes from the resource's own device platform, so how ObjectUnit
                 ' values are written depends on that platform.
@@ -104,7 +104,7 @@ Namespace Configuration.IP2.Synchronization
             propertyAttributes.AddAttribute(resource.CovPeriod, New JsonVisibleAttribute(False))
             propertyAttributes.AddAttribute(resource.CovIncrement, New JsonVisibleAttribute(False))
 
-            propertyAttributes.AddAttribute(resource.Alarm, New JsonVisibleAttribute(False))
+            propertyAttributes.AddAttribute(resource.AlarmProperty, New JsonVisibleAttribute(False))
 
             propertyAttributes.AddAttribute(resource.ObjectName, New JsonPropertyNameAttribute("name"))
         End Sub
@@ -119,7 +119,7 @@ Namespace Configuration.IP2.Synchronization
             propertyAttributes.AddAttribute(resource.CovPeriod, New JsonVisibleAttribute(True))
             propertyAttributes.AddAttribute(resource.CovIncrement, New JsonVisibleAttribute(True))
 
-            propertyAttributes.AddAttribute(resource.Alarm, New JsonVisibleAttribute(True))
+            propertyAttributes.AddAttribute(resource.AlarmProperty, New JsonVisibleAttribute(True))
         End Sub
 
     End Class

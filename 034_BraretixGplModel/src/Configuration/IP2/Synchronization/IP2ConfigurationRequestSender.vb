@@ -219,7 +219,7 @@ Namespace Configuration.IP2.Synchronization
 
             If [error] Is Nothing Then
                 Return False
-            ElseIf errorMode = IP2ConfigurationRequestErrorHandlingMode.NoThrow Then
+            ElseIf errorMode = IP2ConfigurationRequestErrorHandlingMode.NeverThrow Then
                 Return False
             ElseIf errorMode = IP2ConfigurationRequestErrorHandlingMode.AlwaysThrow Then
                 Return True

@@ -53,10 +53,10 @@ Namespace Configuration.IP2.Synchronization
                     Case prop Is ObjectToRead.ObjectUnit : Return False
                     ' COV increment is read only for analog inputs, matching the writer.
                     Case prop Is ObjectToRead.CovIncrement : Return ObjectToRead.ObjectType = ObjectType.AnalogInput
-                    Case prop Is ObjectToRead.PersistBinaryStats : Return ObjectToRead.SignalInterpretation.Value = BacnetIPInputSignalInterpretation.DigitalInput
+                    Case prop Is ObjectToRead.PersistBinaryStats : Return ObjectToRead.SignalInterpretation.Value = BacnetIPInputSignalInterpretation.Digital
                     ' An incoming alarm is applied only when the resource already holds an alarm.
                     ' A resource without one stays without one after a read.
-                    Case prop Is ObjectToRead.Alarm : Return ObjectToRead.Alarm.Value IsNot Nothing
+                    Case prop Is ObjectToRead.AlarmProperty : Return ObjectToRead.AlarmProperty.Value IsNot Nothing
                     Case prop Is ObjectToRead.Minimum, prop Is ObjectToRead.Maximum : Return False
 
                     Case Else : Return True

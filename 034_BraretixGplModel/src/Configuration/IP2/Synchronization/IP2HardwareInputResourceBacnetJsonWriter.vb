@@ -43,9 +43,9 @@ Namespace Configuration.IP2.Synchronization
                 Select Case True
                     Case prop Is ObjectToWrite.ObjectUnit : Return ObjectToWrite.ObjectType = ObjectType.AnalogInput
                     Case prop Is ObjectToWrite.CovIncrement : Return ObjectToWrite.ObjectType = ObjectType.AnalogInput
-                    Case prop Is ObjectToWrite.PersistBinaryStats : Return ObjectToWrite.SignalInterpretation.Value = BacnetIPInputSignalInterpretation.DigitalInput
+                    Case prop Is ObjectToWrite.PersistBinaryStats : Return ObjectToWrite.SignalInterpretation.Value = BacnetIPInputSignalInterpretation.Digital
                     Case prop Is ObjectToWrite.Minimum, prop Is ObjectToWrite.Maximum : Return ObjectToWrite.ObjectType = ObjectType.AnalogInput
-                    Case prop Is ObjectToWrite.Alarm : Return ObjectToWrite.Alarm.Value IsNot Nothing
+                    Case prop Is ObjectToWrite.AlarmProperty : Return ObjectToWrite.AlarmProperty.Value IsNot Nothing
                     Case Else : Return True
                 End Select
             End If

@@ -100,7 +100,7 @@ Namespace Configuration.IP2.Synchronization
 
                 ' The unit is synced under "units", in both views.
                 propertyAttributes.AddAttribute(resource.ObjectUnit, New JsonPropertyNameAttribute("units"))
-                propertyAttributes.AddAttribute(resource.Alarm, New JsonPropertyNameAttribute("alarm"))
+                propertyAttributes.AddAttribute(resource.AlarmProperty, New JsonPropertyNameAttribute("alarm"))
 
                 ' These six flags sit under the "options" path rather than at the root. The writer
                 ' resolves their full name through AttributeResolver, so the path and the name
@@ -154,7 +154,7 @@ Namespace Configuration.IP2.Synchronization
             propertyAttributes.AddAttribute(resource.CovMinSendTime, New JsonVisibleAttribute(False))
             propertyAttributes.AddAttribute(resource.CovPeriod, New JsonVisibleAttribute(False))
             propertyAttributes.AddAttribute(resource.CovIncrement, New JsonVisibleAttribute(False))
-            propertyAttributes.AddAttribute(resource.Alarm, New JsonVisibleAttribute(False))
+            propertyAttributes.AddAttribute(resource.AlarmProperty, New JsonVisibleAttribute(False))
 
             ' ObjectName is given the key "name" only in this view. The BACnet view leaves it
             ' visible without setting a name in this class.
@@ -194,7 +194,7 @@ Namespace Configuration.IP2.Synchronization
             propertyAttributes.AddAttribute(resource.CovMinSendTime, New JsonVisibleAttribute(True))
             propertyAttributes.AddAttribute(resource.CovPeriod, New JsonVisibleAttribute(True))
             propertyAttributes.AddAttribute(resource.CovIncrement, New JsonVisibleAttribute(True))
-            propertyAttributes.AddAttribute(resource.Alarm, New JsonVisibleAttribute(True))
+            propertyAttributes.AddAttribute(resource.AlarmProperty, New JsonVisibleAttribute(True))
 
             propertyAttributes.AddAttribute(resource.Minimum, New JsonPropertyNameAttribute("min-pres-value"))
             propertyAttributes.AddAttribute(resource.Maximum, New JsonPropertyNameAttribute("max-pres-value"))

@@ -96,7 +96,7 @@ Namespace Configuration.IP2.Synchronization
             propertyAttributes.AddAttribute(resource.ReverseAction, New JsonPropertyNameAttribute("reverse-action"))
             ' DuoUseTriac maps to the "output-mode" key.
             propertyAttributes.AddAttribute(resource.DuoUseTriac, New JsonPropertyNameAttribute("output-mode"))
-            propertyAttributes.AddAttribute(resource.Alarm, New JsonPropertyNameAttribute("alarm"))
+            propertyAttributes.AddAttribute(resource.AlarmProperty, New JsonPropertyNameAttribute("alarm"))
 
             ' Visibility for the renamed properties is set only inside these branches. An
             ' unrecognised context leaves them without a visibility attribute from this provider.
@@ -132,7 +132,7 @@ Namespace Configuration.IP2.Synchronization
             propertyAttributes.AddAttribute(resource.MinimumOffTime, New JsonVisibleAttribute(False))
             propertyAttributes.AddAttribute(resource.ReverseAction, New JsonVisibleAttribute(True))
             propertyAttributes.AddAttribute(resource.DuoUseTriac, New JsonVisibleAttribute(True))
-            propertyAttributes.AddAttribute(resource.Alarm, New JsonVisibleAttribute(False))
+            propertyAttributes.AddAttribute(resource.AlarmProperty, New JsonVisibleAttribute(False))
 
             ' Only the hardware I/O context renames ObjectName to "name"; the BACnet context keeps
             ' the base key.
@@ -160,7 +160,7 @@ Namespace Configuration.IP2.Synchronization
             propertyAttributes.AddAttribute(resource.MinimumOffTime, New JsonVisibleAttribute(True))
             propertyAttributes.AddAttribute(resource.ReverseAction, New JsonVisibleAttribute(False))
             propertyAttributes.AddAttribute(resource.DuoUseTriac, New JsonVisibleAttribute(False))
-            propertyAttributes.AddAttribute(resource.Alarm, New JsonVisibleAttribute(True))
+            propertyAttributes.AddAttribute(resource.AlarmProperty, New JsonVisibleAttribute(True))
         End Sub
     End Class
 
@@ -222,10 +222,10 @@ Namespace Configuration.IP2.Synchronization
                     Return ObjectToRead.ObjectType = ObjectType.BinaryOutput
                 Case prop Is ObjectToRead.MinimumOffTime
                     Return ObjectToRead.ObjectType = ObjectType.BinaryOutput
-                Case prop Is ObjectToRead.Alarm
+                Case prop Is ObjectToRead.AlarmProperty
                     ' An alarm is read only into an existing Alarm value, so JSON cannot create
                     ' one where the model holds Nothing.
-                    Return ObjectToRead.Alarm.Value IsNot Nothing
+                    Return ObjectToRead.AlarmProperty.Value IsNot Nothing
                 Case Else
                     Return True
             End Select
@@ -282,8 +282,8 @@ Namespace Configuration.IP2.Synchronization
                     Return ObjectToWrite.ObjectType = ObjectType.BinaryOutput
                 Case prop Is ObjectToWrite.MinimumOffTime
                     Return ObjectToWrite.ObjectType = ObjectType.BinaryOutput
-                Case prop Is ObjectToWrite.Alarm
-                    Return ObjectToWrite.Alarm.Value IsNot Nothing
+                Case prop Is ObjectToWrite.AlarmProperty
+                    Return ObjectToWrite.AlarmProperty.Value IsNot Nothing
                 Case Else
                     Return True
             End Select

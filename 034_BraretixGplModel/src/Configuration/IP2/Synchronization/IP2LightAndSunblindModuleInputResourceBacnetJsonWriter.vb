@@ -36,7 +36,7 @@ Public Class IP2LightAndSunblindModuleInputResourceBacnetJsonWriter
         If Not MyBase.ShouldWriteProperty(prop) Then Return False
 
         ' The alarm is only written when it has a value
-        If prop Is ObjectToWrite.Alarm Then Return ObjectToWrite.Alarm.Value IsNot Nothing
+        If prop Is ObjectToWrite.AlarmProperty Then Return ObjectToWrite.AlarmProperty.Value IsNot Nothing
 
         Return True
     End Function

@@ -70,7 +70,7 @@ Public Class IP2LightAndSunblindModuleInputResourceJsonAttributeProvider
             ' CovPeriod is written under "cov-max-send-time", paired with CovMinSendTime as
             ' "cov-min-send-time".
             propertyAttributes.AddAttribute(resource.CovPeriod, New JsonPropertyNameAttribute("cov-max-send-time"))
-            propertyAttributes.AddAttribute(resource.Alarm, New JsonPropertyNameAttribute("alarm"))
+            propertyAttributes.AddAttribute(resource.AlarmProperty, New JsonPropertyNameAttribute("alarm"))
 
             ' Any other context adds nothing here.
             Select Case Me.ProviderContext
@@ -91,7 +91,7 @@ Public Class IP2LightAndSunblindModuleInputResourceJsonAttributeProvider
         ' input JSON.
         propertyAttributes.AddAttribute(resource.CovMinSendTime, New JsonVisibleAttribute(False))
         propertyAttributes.AddAttribute(resource.CovPeriod, New JsonVisibleAttribute(False))
-        propertyAttributes.AddAttribute(resource.Alarm, New JsonVisibleAttribute(False))
+        propertyAttributes.AddAttribute(resource.AlarmProperty, New JsonVisibleAttribute(False))
 
         ' Special overide for the object name !
         propertyAttributes.AddAttribute(resource.ObjectName, New JsonPropertyNameAttribute("name"))
@@ -105,7 +105,7 @@ Public Class IP2LightAndSunblindModuleInputResourceJsonAttributeProvider
         ' Made visible explicitly in the BACnet context.
         propertyAttributes.AddAttribute(resource.CovMinSendTime, New JsonVisibleAttribute(True))
         propertyAttributes.AddAttribute(resource.CovPeriod, New JsonVisibleAttribute(True))
-        propertyAttributes.AddAttribute(resource.Alarm, New JsonVisibleAttribute(True))
+        propertyAttributes.AddAttribute(resource.AlarmProperty, New JsonVisibleAttribute(True))
 
     End Sub
 

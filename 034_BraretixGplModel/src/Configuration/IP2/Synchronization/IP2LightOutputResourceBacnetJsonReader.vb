@@ -54,10 +54,10 @@ Namespace Configuration.IP2.Synchronization
                 Case prop Is ObjectToRead.CovIncrement
                     ' A COV increment only applies to analog outputs.
                     Return ObjectToRead.ObjectType = ObjectType.analog_output
-                Case prop Is ObjectToRead.Alarm
+                Case prop Is ObjectToRead.AlarmProperty
                     ' The alarm is read only if the resource already has one. A null alarm stays
                     ' null even if the JSON holds one.
-                    Return ObjectToRead.Alarm.Value IsNot Nothing
+                    Return ObjectToRead.AlarmProperty.Value IsNot Nothing
             End Select
 
             Return True

@@ -74,7 +74,7 @@ Namespace Configuration.IP2.Synchronization
                 ' The unit has a JSON name but is written only where the writer's
                 ' ShouldWriteProperty allows it.
                 propertyAttributes.AddAttribute(resource.ObjectUnit, New JsonPropertyNameAttribute("units"))
-                propertyAttributes.AddAttribute(resource.Alarm, New JsonPropertyNameAttribute("alarm"))
+                propertyAttributes.AddAttribute(resource.AlarmProperty, New JsonPropertyNameAttribute("alarm"))
 
                 ' Unit and output type are written using the enum representations of the
                 ' resource's device platform.
@@ -106,7 +106,7 @@ Namespace Configuration.IP2.Synchronization
             propertyAttributes.AddAttribute(resource.CovMinSendTime, New JsonVisibleAttribute(False))
             propertyAttributes.AddAttribute(resource.CovPeriod, New JsonVisibleAttribute(False))
             propertyAttributes.AddAttribute(resource.CovIncrement, New JsonVisibleAttribute(False))
-            propertyAttributes.AddAttribute(resource.Alarm, New JsonVisibleAttribute(False))
+            propertyAttributes.AddAttribute(resource.AlarmProperty, New JsonVisibleAttribute(False))
 
             propertyAttributes.AddAttribute(resource.ObjectName, New JsonPropertyNameAttribute("name"))
         End Sub
@@ -125,7 +125,7 @@ Namespace Configuration.IP2.Synchronization
             propertyAttributes.AddAttribute(resource.CovMinSendTime, New JsonVisibleAttribute(True))
             propertyAttributes.AddAttribute(resource.CovPeriod, New JsonVisibleAttribute(True))
             propertyAttributes.AddAttribute(resource.CovIncrement, New JsonVisibleAttribute(True))
-            propertyAttributes.AddAttribute(resource.Alarm, New JsonVisibleAttribute(True))
+            propertyAttributes.AddAttribute(resource.AlarmProperty, New JsonVisibleAttribute(True))
         End Sub
 
     End Class

@@ -226,8 +226,8 @@ Namespace Configuration.IP2.Synchronization
                         Return Me.ObjectToWrite.ObjectType = ObjectType.AnalogOutput
                     Case prop Is Me.ObjectToWrite.ObjectUnit
                         Return Me.ObjectToWrite.ObjectType = ObjectType.AnalogOutput
-                    Case prop Is Me.ObjectToWrite.Alarm
-                        Return Me.ObjectToWrite.Alarm.Value IsNot Nothing
+                    Case prop Is Me.ObjectToWrite.AlarmProperty
+                        Return Me.ObjectToWrite.AlarmProperty.Value IsNot Nothing
                     Case Else
                         Return True
                 End Select

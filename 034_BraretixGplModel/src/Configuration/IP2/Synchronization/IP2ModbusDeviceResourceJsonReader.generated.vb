@@ -223,7 +223,7 @@ Namespace Configuration.IP2.Synchronization
             If JsonTools.ReadIfAvailable(Of String)(node, byteSwapJsonPointer, byteSwapValue) Then
 
                 If String.Equals(byteSwapValue, "true", StringComparison.InvariantCultureIgnoreCase) Then
-                    tmpByteOrdering = tmpByteOrdering Or ModbusPointByteOrdering.ByteSwapping
+                    tmpByteOrdering = tmpByteOrdering Or ModbusPointByteOrdering.ByteSwap
                 End If
 
             End If
@@ -249,7 +249,7 @@ Namespace Configuration.IP2.Synchronization
             If JsonTools.ReadIfAvailable(Of String)(node, byteSwapJsonPointer, byteSwapValue) Then
 
                 If String.Equals(byteSwapValue, "true", StringComparison.InvariantCultureIgnoreCase) Then
-                    tmpByteOrdering = tmpByteOrdering Or ModbusPointByteOrdering.ByteSwapping
+                    tmpByteOrdering = tmpByteOrdering Or ModbusPointByteOrdering.ByteSwap
                 End If
 
             End If
@@ -261,7 +261,7 @@ Namespace Configuration.IP2.Synchronization
             If JsonTools.ReadIfAvailable(Of String)(node, wordSwapJsonPointer, wordSwapValue) Then
 
                 If String.Equals(wordSwapValue, "true", StringComparison.InvariantCultureIgnoreCase) Then
-                    tmpByteOrdering = tmpByteOrdering Or ModbusPointByteOrdering.WordSwapping
+                    tmpByteOrdering = tmpByteOrdering Or ModbusPointByteOrdering.WordSwap
                 End If
 
             End If
@@ -285,7 +285,7 @@ Namespace Configuration.IP2.Synchronization
             If JsonTools.ReadIfAvailable(Of String)(node, byteSwapJsonPointer, byteSwapValue) Then
 
                 If String.Equals(byteSwapValue, "true", StringComparison.InvariantCultureIgnoreCase) Then
-                    tmpByteOrdering = tmpByteOrdering Or ModbusPointByteOrdering.ByteSwapping
+                    tmpByteOrdering = tmpByteOrdering Or ModbusPointByteOrdering.ByteSwap
                 End If
 
             End If
@@ -297,7 +297,7 @@ Namespace Configuration.IP2.Synchronization
             If JsonTools.ReadIfAvailable(Of String)(node, wordSwapJsonPointer, wordSwapValue) Then
 
                 If String.Equals(wordSwapValue, "true", StringComparison.InvariantCultureIgnoreCase) Then
-                    tmpByteOrdering = tmpByteOrdering Or ModbusPointByteOrdering.WordSwapping
+                    tmpByteOrdering = tmpByteOrdering Or ModbusPointByteOrdering.WordSwap
                 End If
 
             End If
@@ -309,7 +309,7 @@ Namespace Configuration.IP2.Synchronization
             If JsonTools.ReadIfAvailable(Of String)(node, doubleWordSwapJsonPointer, doubleWordSwapValue) Then
 
                 If String.Equals(doubleWordSwapValue, "true", StringComparison.InvariantCultureIgnoreCase) Then
-                    tmpByteOrdering = tmpByteOrdering Or ModbusPointByteOrdering.DoubleWordSwapping
+                    tmpByteOrdering = tmpByteOrdering Or ModbusPointByteOrdering.DoubleWordSwap
                 End If
 
             End If
@@ -332,7 +332,7 @@ Namespace Configuration.IP2.Synchronization
             If JsonTools.ReadIfAvailable(Of String)(node, byteSwapJsonPointer, byteSwapValue) Then
 
                 If String.Equals(byteSwapValue, "true", StringComparison.InvariantCultureIgnoreCase) Then
-                    tmpByteOrdering = tmpByteOrdering Or ModbusPointByteOrdering.ByteSwapping
+                    tmpByteOrdering = tmpByteOrdering Or ModbusPointByteOrdering.ByteSwap
                 End If
 
             End If
@@ -344,7 +344,7 @@ Namespace Configuration.IP2.Synchronization
             If JsonTools.ReadIfAvailable(Of String)(node, wordSwapJsonPointer, wordSwapValue) Then
 
                 If String.Equals(wordSwapValue, "true", StringComparison.InvariantCultureIgnoreCase) Then
-                    tmpByteOrdering = tmpByteOrdering Or ModbusPointByteOrdering.WordSwapping
+                    tmpByteOrdering = tmpByteOrdering Or ModbusPointByteOrdering.WordSwap
                 End If
 
             End If
@@ -367,7 +367,7 @@ Namespace Configuration.IP2.Synchronization
             If JsonTools.ReadIfAvailable(Of String)(node, byteSwapJsonPointer, byteSwapValue) Then
 
                 If String.Equals(byteSwapValue, "true", StringComparison.InvariantCultureIgnoreCase) Then
-                    tmpByteOrdering = tmpByteOrdering Or ModbusPointByteOrdering.ByteSwapping
+                    tmpByteOrdering = tmpByteOrdering Or ModbusPointByteOrdering.ByteSwap
                 End If
 
             End If
@@ -379,7 +379,7 @@ Namespace Configuration.IP2.Synchronization
             If JsonTools.ReadIfAvailable(Of String)(node, wordSwapJsonPointer, wordSwapValue) Then
 
                 If String.Equals(wordSwapValue, "true", StringComparison.InvariantCultureIgnoreCase) Then
-                    tmpByteOrdering = tmpByteOrdering Or ModbusPointByteOrdering.WordSwapping
+                    tmpByteOrdering = tmpByteOrdering Or ModbusPointByteOrdering.WordSwap
                 End If
 
             End If
@@ -391,7 +391,7 @@ Namespace Configuration.IP2.Synchronization
             If JsonTools.ReadIfAvailable(Of String)(node, doubleWordSwapJsonPointer, doubleWordSwapValue) Then
 
                 If String.Equals(doubleWordSwapValue, "true", StringComparison.InvariantCultureIgnoreCase) Then
-                    tmpByteOrdering = tmpByteOrdering Or ModbusPointByteOrdering.DoubleWordSwapping
+                    tmpByteOrdering = tmpByteOrdering Or ModbusPointByteOrdering.DoubleWordSwap
                 End If
 
             End If

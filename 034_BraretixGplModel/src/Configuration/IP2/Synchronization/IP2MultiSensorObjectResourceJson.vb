@@ -239,7 +239,7 @@ Namespace Configuration.IP2.Synchronization
                 propertyAttributes.AddAttribute(mspResource.CovIncrement, New JsonPropertyNameAttribute("cov-increment"))
 
                 propertyAttributes.AddAttribute(mspResource.ObjectUnit, New JsonPropertyNameAttribute("units"))
-                propertyAttributes.AddAttribute(mspResource.Alarm, New JsonPropertyNameAttribute("alarm"))
+                propertyAttributes.AddAttribute(mspResource.AlarmProperty, New JsonPropertyNameAttribute("alarm"))
 
                 ' The context-specific attributes are added after the common ones. Any other
                 ' context adds nothing more.
@@ -269,7 +269,7 @@ Namespace Configuration.IP2.Synchronization
             propertyAttributes.AddAttribute(resource.CovMinSendTime, New JsonVisibleAttribute(False))
             propertyAttributes.AddAttribute(resource.CovPeriod, New JsonVisibleAttribute(False))
             propertyAttributes.AddAttribute(resource.CovIncrement, New JsonVisibleAttribute(False))
-            propertyAttributes.AddAttribute(resource.Alarm, New JsonVisibleAttribute(False))
+            propertyAttributes.AddAttribute(resource.AlarmProperty, New JsonVisibleAttribute(False))
 
             ' ObjectName gets the JSON name "name" only in the input context. The other contexts
             ' add no name for it here.
@@ -291,7 +291,7 @@ Namespace Configuration.IP2.Synchronization
             propertyAttributes.AddAttribute(resource.CovPeriod, New JsonVisibleAttribute(True))
             propertyAttributes.AddAttribute(resource.CovIncrement, New JsonVisibleAttribute(True))
 
-            propertyAttributes.AddAttribute(resource.Alarm, New JsonVisibleAttribute(True))
+            propertyAttributes.AddAttribute(resource.AlarmProperty, New JsonVisibleAttribute(True))
         End Sub
     End Class
 

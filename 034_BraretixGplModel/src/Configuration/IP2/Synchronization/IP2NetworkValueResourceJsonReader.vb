@@ -128,7 +128,7 @@ Namespace Configuration.IP2.Synchronization
             ' More than one managed property always means Remote. Neither the device instance nor
             ' the operation strings are checked.
             If IsReadingRemoteObject(node) Then
-                ObjectToRead.Operation.FastSetValue(BacnetIPNetworkValueOperation.Remote)
+                ObjectToRead.Operation.FastSetValue(BacnetIPNetworkValueOperation.RemoteObject)
                 Return
             End If
             ' When the target URI cannot be parsed, the Operation is left unchanged.
@@ -144,20 +144,20 @@ Namespace Configuration.IP2.Synchronization
                             ' unchanged.
                             Select Case operation
                                 Case "Read"
-                                    ObjectToRead.Operation.FastSetValue(BacnetIPNetworkValueOperation.ReadLocal)
+                                    ObjectToRead.Operation.FastSetValue(BacnetIPNetworkValueOperation.ReadLocalProperty)
                                 Case "Write"
-                                    ObjectToRead.Operation.FastSetValue(BacnetIPNetworkValueOperation.WriteLocal)
+                                    ObjectToRead.Operation.FastSetValue(BacnetIPNetworkValueOperation.WriteLocalProperty)
                                 Case "ReadWrite"
-                                    ObjectToRead.Operation.FastSetValue(BacnetIPNetworkValueOperation.ReadWriteLocal)
+                                    ObjectToRead.Operation.FastSetValue(BacnetIPNetworkValueOperation.ReadWriteLocalProperty)
                             End Select
                         Else
                             Select Case operation
                                 Case "Read"
-                                    ObjectToRead.Operation.FastSetValue(BacnetIPNetworkValueOperation.Read)
+                                    ObjectToRead.Operation.FastSetValue(BacnetIPNetworkValueOperation.ReadRemoteProperty)
                                 Case "Write"
-                                    ObjectToRead.Operation.FastSetValue(BacnetIPNetworkValueOperation.Write)
+                                    ObjectToRead.Operation.FastSetValue(BacnetIPNetworkValueOperation.WriteRemoteProperty)
                                 Case "ReadWrite"
-                                    ObjectToRead.Operation.FastSetValue(BacnetIPNetworkValueOperation.ReadWrite)
+                                    ObjectToRead.Operation.FastSetValue(BacnetIPNetworkValueOperation.ReadWriteRemoteProperty)
                             End Select
                         End If
                     End If

@@ -88,11 +88,11 @@ Namespace Configuration.IP2.Synchronization
             ' property instance of ObjectToWrite, not an equal value.
             Select Case True
                 Case prop Is ObjectToWrite.ObjectName
-                    Return ObjectToWrite.Operation.Value = BacnetIPNetworkValueOperation.Remote
+                    Return ObjectToWrite.Operation.Value = BacnetIPNetworkValueOperation.RemoteObject
                 ' Compared through IPResource so the test uses the member declared there. The
                 ' reader sets that same member.
                 Case prop Is DirectCast(ObjectToWrite, IPResource).ObjectDescription
-                    Return ObjectToWrite.Operation.Value = BacnetIPNetworkValueOperation.Remote
+                    Return ObjectToWrite.Operation.Value = BacnetIPNetworkValueOperation.RemoteObject
                 Case Else
                     ' All other properties follow the base rules.
                     Return MyBase.ShouldWriteProperty(prop)

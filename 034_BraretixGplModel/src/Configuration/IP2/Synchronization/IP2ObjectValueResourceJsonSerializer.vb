@@ -33,8 +33,8 @@ Namespace Configuration.IP2.Synchronization
                 propertyAttributes.AddAttribute(valueResource.CovPeriod, New JsonPropertyNameAttribute("cov-max-send-time"))
 
                 ' Alarm can be Nothing, so it is named only when present.
-                If valueResource.Alarm IsNot Nothing Then
-                    propertyAttributes.AddAttribute(valueResource.Alarm, New JsonPropertyNameAttribute("alarm"))
+                If valueResource.AlarmProperty IsNot Nothing Then
+                    propertyAttributes.AddAttribute(valueResource.AlarmProperty, New JsonPropertyNameAttribute("alarm"))
                 End If
             End If
         End Sub

@@ -417,7 +417,7 @@ Namespace Configuration.IP2.Synchronization
                 ' ObjectUnit is made visible above and renamed here. Both attributes are added for
                 ' the same property.
                 propertyAttributes.AddAttribute(smartVueObject.ObjectUnit, New JsonPropertyNameAttribute("units"))
-                propertyAttributes.AddAttribute(smartVueObject.Alarm, New JsonPropertyNameAttribute("alarm"))
+                propertyAttributes.AddAttribute(smartVueObject.AlarmProperty, New JsonPropertyNameAttribute("alarm"))
 
                 ' Context-specific attributes are added after the common ones, for the same
                 ' properties.
@@ -440,7 +440,7 @@ Namespace Configuration.IP2.Synchronization
             propertyAttributes.AddAttribute(resource.CovMinSendTime, New JsonVisibleAttribute(False))
             propertyAttributes.AddAttribute(resource.CovPeriod, New JsonVisibleAttribute(False))
             propertyAttributes.AddAttribute(resource.CovIncrement, New JsonVisibleAttribute(False))
-            propertyAttributes.AddAttribute(resource.Alarm, New JsonVisibleAttribute(False))
+            propertyAttributes.AddAttribute(resource.AlarmProperty, New JsonVisibleAttribute(False))
             propertyAttributes.AddAttribute(resource.ObjectName, New JsonPropertyNameAttribute("name"))
         End Sub
 
@@ -454,7 +454,7 @@ Namespace Configuration.IP2.Synchronization
             propertyAttributes.AddAttribute(resource.CovMinSendTime, New JsonVisibleAttribute(True))
             propertyAttributes.AddAttribute(resource.CovPeriod, New JsonVisibleAttribute(True))
             propertyAttributes.AddAttribute(resource.CovIncrement, New JsonVisibleAttribute(True))
-            propertyAttributes.AddAttribute(resource.Alarm, New JsonVisibleAttribute(True))
+            propertyAttributes.AddAttribute(resource.AlarmProperty, New JsonVisibleAttribute(True))
         End Sub
     End Class
 

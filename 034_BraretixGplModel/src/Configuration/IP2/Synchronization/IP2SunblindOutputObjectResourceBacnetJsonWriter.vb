@@ -37,8 +37,8 @@ Namespace Configuration.IP2.Synchronization
             Select Case True
                 ' Alarm is left out while its value is Nothing. All other properties follow only
                 ' the base filter.
-                Case prop Is ObjectToWrite.Alarm
-                    Return ObjectToWrite.Alarm.Value IsNot Nothing
+                Case prop Is ObjectToWrite.AlarmProperty
+                    Return ObjectToWrite.AlarmProperty.Value IsNot Nothing
                 Case Else
                     Return True
             End Select

@@ -228,39 +228,39 @@ Public Class IP2SynchronizationManager
         MyBase.AddParameter(New SynchronizationParameter("FirstSynchronization", "First synchronization", False, SynchronizationParameterOption.None))
         ' SaveInKeepSymbolNames is only given to options that change project content.
         ' InitializeTasks checks that option to decide on the early save.
-        MyBase.AddParameter(New SynchronizationParameter("DownloadConfiguration", "Project's configuration", True, SynchronizationParameterOption.Persistent Or SynchronizationParameterOption.SaveInKeepSymbolNames))
-        MyBase.AddParameter(New SynchronizationParameter("SendSchedules", "Force schedule's and calendar's configuration override", False, SynchronizationParameterOption.Persistent))
-        MyBase.AddParameter(New SynchronizationParameter("WriteGeneralValues", "Reinitialize non-controller specific values", False, SynchronizationParameterOption.Persistent Or SynchronizationParameterOption.SaveInKeepSymbolNames))
-        MyBase.AddParameter(New SynchronizationParameter("WriteControllerSpecificValues", "Reinitialize controller specific values", False, SynchronizationParameterOption.Persistent Or SynchronizationParameterOption.SaveInKeepSymbolNames))
-        MyBase.AddParameter(New SynchronizationParameter("WriteControllerSpecificConfiguration", "Reinitialize controller specific configurations (Network objects)", False, SynchronizationParameterOption.Persistent Or SynchronizationParameterOption.SaveInKeepSymbolNames))
-        MyBase.AddParameter(New SynchronizationParameter("ResetPersistency", "Reinitialize persistency", False, SynchronizationParameterOption.Persistent))
-        MyBase.AddParameter(New SynchronizationParameter("ReleaseEmergencyOverridesValues", "Release emergency overrides (Priority 1)", False, SynchronizationParameterOption.Persistent))
-        MyBase.AddParameter(New SynchronizationParameter("ReleaseOverridesValues", "Release overrides (Priority 8 + out of service)", False, SynchronizationParameterOption.Persistent))
-        MyBase.AddParameter(New SynchronizationParameter("ClearObjectValues", "Clear object’s values (All priorities + out of service)", False, SynchronizationParameterOption.Persistent))
-        MyBase.AddParameter(New SynchronizationParameter("CompileCodeAndSendToDevice", "Compile code and send it to device", True, SynchronizationParameterOption.Persistent Or SynchronizationParameterOption.SaveInKeepSymbolNames))
-        MyBase.AddParameter(New SynchronizationParameter("RebootController", "Reboot controller", False, SynchronizationParameterOption.Persistent))
-        MyBase.AddParameter(New SynchronizationParameter("UploadConfiguration", "Upload configuration values from device", True, SynchronizationParameterOption.Persistent))
-        MyBase.AddParameter(New SynchronizationParameter("UploadNonControllerSpecific", "Update default value of non-controller specific values from priority 16", True, SynchronizationParameterOption.Persistent))
-        MyBase.AddParameter(New SynchronizationParameter("UploadControllerSpecific", "Update default value of controller specific values from priority 16", True, SynchronizationParameterOption.Persistent))
+        MyBase.AddParameter(New SynchronizationParameter("DownloadConfiguration", "Project's configuration", True, SynchronizationParameterOption.RequiresNetworkAccess Or SynchronizationParameterOption.RequiresSavingProject))
+        MyBase.AddParameter(New SynchronizationParameter("SendSchedules", "Force schedule's and calendar's configuration override", False, SynchronizationParameterOption.RequiresNetworkAccess))
+        MyBase.AddParameter(New SynchronizationParameter("WriteGeneralValues", "Reinitialize non-controller specific values", False, SynchronizationParameterOption.RequiresNetworkAccess Or SynchronizationParameterOption.RequiresSavingProject))
+        MyBase.AddParameter(New SynchronizationParameter("WriteControllerSpecificValues", "Reinitialize controller specific values", False, SynchronizationParameterOption.RequiresNetworkAccess Or SynchronizationParameterOption.RequiresSavingProject))
+        MyBase.AddParameter(New SynchronizationParameter("WriteControllerSpecificConfiguration", "Reinitialize controller specific configurations (Network objects)", False, SynchronizationParameterOption.RequiresNetworkAccess Or SynchronizationParameterOption.RequiresSavingProject))
+        MyBase.AddParameter(New SynchronizationParameter("ResetPersistency", "Reinitialize persistency", False, SynchronizationParameterOption.RequiresNetworkAccess))
+        MyBase.AddParameter(New SynchronizationParameter("ReleaseEmergencyOverridesValues", "Release emergency overrides (Priority 1)", False, SynchronizationParameterOption.RequiresNetworkAccess))
+        MyBase.AddParameter(New SynchronizationParameter("ReleaseOverridesValues", "Release overrides (Priority 8 + out of service)", False, SynchronizationParameterOption.RequiresNetworkAccess))
+        MyBase.AddParameter(New SynchronizationParameter("ClearObjectValues", "Clear object’s values (All priorities + out of service)", False, SynchronizationParameterOption.RequiresNetworkAccess))
+        MyBase.AddParameter(New SynchronizationParameter("CompileCodeAndSendToDevice", "Compile code and send it to device", True, SynchronizationParameterOption.RequiresNetworkAccess Or SynchronizationParameterOption.RequiresSavingProject))
+        MyBase.AddParameter(New SynchronizationParameter("RebootController", "Reboot controller", False, SynchronizationParameterOption.RequiresNetworkAccess))
+        MyBase.AddParameter(New SynchronizationParameter("UploadConfiguration", "Upload configuration values from device", True, SynchronizationParameterOption.RequiresNetworkAccess))
+        MyBase.AddParameter(New SynchronizationParameter("UploadNonControllerSpecific", "Update default value of non-controller specific values from priority 16", True, SynchronizationParameterOption.RequiresNetworkAccess))
+        MyBase.AddParameter(New SynchronizationParameter("UploadControllerSpecific", "Update default value of controller specific values from priority 16", True, SynchronizationParameterOption.RequiresNetworkAccess))
 
         'Set the parameters direction
-        FirstSynchronizationParameter.Direction = SynchronizationDirection.ProjectToDevice
+        FirstSynchronizationParameter.Direction = SynchronizationDirection.DownloadToDevice
         ' Directions split the options between writing to the device and reading from it. The
         ' early and late project saves depend on the manager's direction.
-        DownloadConfigurationParameter.Direction = SynchronizationDirection.ProjectToDevice
-        WriteGeneralValuesParameter.Direction = SynchronizationDirection.ProjectToDevice
-        WriteControllerSpecificValuesParameter.Direction = SynchronizationDirection.ProjectToDevice
-        WriteControllerSpecificConfigurationParameter.Direction = SynchronizationDirection.ProjectToDevice
-        ResetPersistencyParameter.Direction = SynchronizationDirection.ProjectToDevice
-        SendSchedulesParameter.Direction = SynchronizationDirection.ProjectToDevice
-        ReleaseEmergencyOverridesValuesParameter.Direction = SynchronizationDirection.ProjectToDevice
-        ReleaseOverridesValuesParameter.Direction = SynchronizationDirection.ProjectToDevice
-        ClearObjectValuesParameter.Direction = SynchronizationDirection.ProjectToDevice
-        RebootControllerParameter.Direction = SynchronizationDirection.ProjectToDevice
-        CompileCodeAndSendToDeviceParameter.Direction = SynchronizationDirection.ProjectToDevice
-        UploadConfigurationParameter.Direction = SynchronizationDirection.DeviceToProject
-        UploadNonControllerSpecificParameter.Direction = SynchronizationDirection.DeviceToProject
-        UploadControllerSpecificParameter.Direction = SynchronizationDirection.DeviceToProject
+        DownloadConfigurationParameter.Direction = SynchronizationDirection.DownloadToDevice
+        WriteGeneralValuesParameter.Direction = SynchronizationDirection.DownloadToDevice
+        WriteControllerSpecificValuesParameter.Direction = SynchronizationDirection.DownloadToDevice
+        WriteControllerSpecificConfigurationParameter.Direction = SynchronizationDirection.DownloadToDevice
+        ResetPersistencyParameter.Direction = SynchronizationDirection.DownloadToDevice
+        SendSchedulesParameter.Direction = SynchronizationDirection.DownloadToDevice
+        ReleaseEmergencyOverridesValuesParameter.Direction = SynchronizationDirection.DownloadToDevice
+        ReleaseOverridesValuesParameter.Direction = SynchronizationDirection.DownloadToDevice
+        ClearObjectValuesParameter.Direction = SynchronizationDirection.DownloadToDevice
+        RebootControllerParameter.Direction = SynchronizationDirection.DownloadToDevice
+        CompileCodeAndSendToDeviceParameter.Direction = SynchronizationDirection.DownloadToDevice
+        UploadConfigurationParameter.Direction = SynchronizationDirection.UploadFromDevice
+        UploadNonControllerSpecificParameter.Direction = SynchronizationDirection.UploadFromDevice
+        UploadControllerSpecificParameter.Direction = SynchronizationDirection.UploadFromDevice
 
         'Values uploads are not selected by default
         UploadNonControllerSpecificParameter.Value = False
@@ -336,7 +336,7 @@ Public Class IP2SynchronizationManager
     Public Overrides Sub InitializeTasks()
 
         'Do we save in the 'Keep symbols names' mode?
-        If Me.Direction = SynchronizationDirection.ProjectToDevice AndAlso Me.IsParameterOptionSupported(SynchronizationParameterOption.SaveInKeepSymbolNames) Then
+        If Me.Direction = SynchronizationDirection.DownloadToDevice AndAlso Me.IsParameterOptionSupported(SynchronizationParameterOption.RequiresSavingProject) Then
             ' Runs after PrepareProject, because that task is inserted at index 0 once all other
             ' tasks are queued. OriginalResourceManager is therefore set before SaveProject
             ' compares it.
@@ -410,7 +410,7 @@ Public Class IP2SynchronizationManager
         End If
 
         'Do we save in normal mode
-        If Me.Direction = SynchronizationDirection.DeviceToProject Then
+        If Me.Direction = SynchronizationDirection.UploadFromDevice Then
             'Do we update the user's project?
             Tasks.Add(New SynchronizationTaskInfo("Save project to database", AddressOf Me.SaveProject))
         End If
@@ -482,7 +482,7 @@ Public Class IP2SynchronizationManager
         If (Not keepSymbolNames) OrElse ForceApplyControllerSpecificData Then
             'Initialize write controller specific data
             Dim writeControllerSpecificData As Boolean = True
-            If Me.Direction = SynchronizationDirection.ProjectToDevice Then
+            If Me.Direction = SynchronizationDirection.DownloadToDevice Then
                 writeControllerSpecificData = Not CType(WriteControllerSpecificConfigurationParameter.Value, Boolean)
             End If
             If writeControllerSpecificData Then

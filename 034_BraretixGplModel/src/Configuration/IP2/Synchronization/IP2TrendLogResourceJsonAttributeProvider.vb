@@ -53,8 +53,8 @@ Public Class IP2TrendLogResourceJsonAttributeProvider
             propertyAttributes.AddAttribute(trendLogResource.AlignIntervals, New JsonPropertyNameAttribute("align-intervals"))
             propertyAttributes.AddAttribute(trendLogResource.IntervalOffset, New JsonPropertyNameAttribute("interval-offset"))
             ' Alarm is optional, so a name is registered only when the resource has one.
-            If (trendLogResource.Alarm IsNot Nothing) Then
-                propertyAttributes.AddAttribute(trendLogResource.Alarm, New JsonPropertyNameAttribute("alarm"))
+            If (trendLogResource.AlarmProperty IsNot Nothing) Then
+                propertyAttributes.AddAttribute(trendLogResource.AlarmProperty, New JsonPropertyNameAttribute("alarm"))
             End If
         End If
     End Sub

@@ -130,7 +130,7 @@ Namespace Configuration.IP2.Synchronization
 			propertyAttributes.AddAttribute(resource.CovMinSendTime, New JsonVisibleAttribute(False))
 			propertyAttributes.AddAttribute(resource.CovPeriod, New JsonVisibleAttribute(False))
 			propertyAttributes.AddAttribute(resource.CovIncrement, New JsonVisibleAttribute(False))
-			propertyAttributes.AddAttribute(resource.Alarm, New JsonVisibleAttribute(False))
+			propertyAttributes.AddAttribute(resource.AlarmProperty, New JsonVisibleAttribute(False))
 			propertyAttributes.AddAttribute(resource.ObjectName, New JsonPropertyNameAttribute("name"))
 
 		End Sub
@@ -156,7 +156,7 @@ Namespace Configuration.IP2.Synchronization
 			' property.
 			propertyAttributes.AddAttribute(resource.CovPeriod, New JsonPropertyNameAttribute("cov-max-send-time"))
 			propertyAttributes.AddAttribute(resource.CovIncrement, New JsonPropertyNameAttribute("cov-increment"))
-			propertyAttributes.AddAttribute(resource.Alarm, New JsonPropertyNameAttribute("alarm"))
+			propertyAttributes.AddAttribute(resource.AlarmProperty, New JsonPropertyNameAttribute("alarm"))
 
 		End Sub
 
