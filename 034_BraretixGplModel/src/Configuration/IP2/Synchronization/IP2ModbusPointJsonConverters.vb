@@ -185,7 +185,7 @@ Namespace Configuration.IP2.Synchronization
                     value = Single.NaN
                 Else
                     Select Case ObjectToRead.DataType.Value
-                        Case ModbusPointDataType.DigitalValue
+                        Case ModbusPointDataType.Bit
                             value = If(Convert.ToBoolean(jsonValue), 1.0F, 0.0F)
                         Case Else
                             value = Convert.ToSingle(jsonValue)
@@ -270,7 +270,7 @@ Namespace Configuration.IP2.Synchronization
             Dim value As Object = ObjectToWrite.DefaultValue.Value
             Dim jsonPropertyName = AttributeResolver.GetJsonPropertyName(ObjectToWrite.DefaultValue)
             Select Case ObjectToWrite.DataType.Value
-                Case ModbusPointDataType.DigitalValue
+                Case ModbusPointDataType.Bit
                     value = (ObjectToWrite.DefaultValue.Value <> 0)
             End Select
             JsonTools.WriteElementValueFromPath(node, jsonPropertyName, value)

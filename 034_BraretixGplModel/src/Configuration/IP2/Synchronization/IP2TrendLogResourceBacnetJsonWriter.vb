@@ -37,7 +37,7 @@ Public Class IP2TrendLogResourceBacnetJsonWriter
                 Dim logInterval As Integer
                 'Conversion
                 Select Case ObjectToWrite.LoggingType.Value
-                    Case BacnetIPTrendLoggingType.PollTransfer
+                    Case BacnetIPTrendLoggingType.Polled
                         logInterval = CInt(ObjectToWrite.LogInterval.Value * 100)
                     Case Else
                         logInterval = 0
@@ -47,7 +47,7 @@ Public Class IP2TrendLogResourceBacnetJsonWriter
                 Dim val As Integer
                 'Conversion
                 Select Case ObjectToWrite.LoggingType.Value
-                    Case BacnetIPTrendLoggingType.CovLoggerPoll
+                    Case BacnetIPTrendLoggingType.Cov
                         val = CInt(ObjectToWrite.FallbackPollInterval.Value)
                     Case Else
                         val = 900
