@@ -1,0 +1,223 @@
+Imports System.Runtime.Serialization
+Imports Braretix.Gpl.Model.Configuration.IP
+Imports Braretix.Gpl.Model.Configuration.IP2.ChangeDetection
+Imports Braretix.Gpl.Model.Configuration.IP2.Resource.Extensions
+Imports Braretix.Gpl.Model.Configuration.IP2.Synchronization
+Imports Braretix.Gpl.Model.Platforms
+Imports Braretix.Gpl.Model.Platforms.IP2
+Imports Braretix.Gpl.Model.Platforms.IP2.DeviceTemplates
+Imports Braretix.Shared.ObjectRead.Json
+Imports Braretix.Shared.ObjectWrite.Json
+Imports Braretix.Shared.Serialization
+
+Namespace Configuration.IP2
+    ''' <summary>
+    ''' BACnet object of a multi sensor input on an IP2 device. It is bound to its multi sensor
+    ''' input on the device by two bindings: the object itself and its reliability.
+    ''' </summary>
+    <Serializable>
+    <PlatformInheritedSurrogate>
+    <IP2DevicePackageRequirement("com.braretix.dcaf.bacnet")>
+    <IP2DevicePackageRequirement("com.braretix.dcaf.subnet")>
+    <PlatformResource(GetType(IP2Platform))>
+    <ObjectJsonWriter(GetType(IP2MultiSensorObjectResourceGfxJsonWriter))>
+    <ObjectJsonReader(GetType(IP2MultiSensorObjectResourceGfxJsonReader))>
+    Public Class IP2MultiSensorBacnetObjectResource
+        Inherits BacnetIPMultiSensorObjectResource
+        Implements IIP2Resource
+        Implements IBindingOwner
+
+        ''' <summary>
+        ''' Keys used to register, set up and look up the two bindings (the GFX writer reads them
+        ''' under these names).
+        ''' </summary>
+        Public Const BacnetMultiSensorInputBindingName As String = "BacnetMultiSensorInput"
+        Public Const BacnetMultiSensorInputReliabilityBindingName As String = "BacnetMultiSensorInputReliability"
+
+        <NonSerialized>
+        Private m_BindingOwnerGuid As String
+
+        <NonSerialized>
+        Private m_BindingManager As IP2ResourceBindingManager
+
+        <NonSerialized>
+        Private m_ConfigurationDataHandler As IP2ResourceConfigurationDataHandler
+
+        Public Sub New(index As Integer)
+            MyBase.New(index)
+            m_ConfigurationDataHandler = New IP2ResourceGenericConfigurationDataHandler(Of IP2MultiSensorObjectGfxConfigurationAnalyzer)(Me)
+            InitializeBindingManager()
+        End Sub
+
+        Protected Sub New(info As SerializationInfo, context As StreamingContext)
+            MyBase.New(info, context)
+            ' NonSerialized fields are not restored by deserialization.
+            m_ConfigurationDataHandler = New IP2ResourceGenericConfigurationDataHandler(Of IP2MultiSensorObjectGfxConfigurationAnalyzer)(Me)
+            InitializeBindingManager()
+        End Sub
+
+        Private Sub InitializeBindingManager()
+            m_BindingOwnerGuid = IP2BindingManagementResource.GenerateBindingOwnerGuid()
+            m_BindingManager = New IP2ResourceBindingManager(Me)
+        End Sub
+
+        Private ReadOnly Property FormatParameters As Dictionary(Of String, ComponentFormatParameter) Implements IComponentFormatParameterProvider.FormatParameters
+            Get
+                Dim parameters As Dictionary(Of String, ComponentFormatParameter) = Me.GetComponentFormatParameters()
+                parameters.Add("moduleId", New ComponentFormatParameter(CStr(GetModuleNumber()), "(?<moduleId>\d+)"))
+                parameters.Add("inputType", New ComponentFormatParameter(GetInputTypeEnumDeviceRepresentation(InputType.Value), "(?<inputType>[a-z-]+)"))
+                parameters.Add("bacnetMultiSensorInputBindingId", New ComponentFormatParameter(BindingManager.GetBinding(BacnetMultiSensorInputBindingName)?.Id.Value))
+                parameters.Add("bacnetMultiSensorInputReliabilityBindingId", New ComponentFormatParameter(BindingManager.GetBinding(BacnetMultiSensorInputReliabilityBindingName)?.Id.Value))
+                Return parameters
+            End Get
+        End Property
+
+        Private ReadOnly Property IGfxConfigurableObject_Id As String Implements IGfxConfigurableObject.Id
+            Get
+                Return Me.GetResourceConfigurationId()
+            End Get
+        End Property
+
+        Private ReadOnly Property IBindingOwner_Guid As String Implements IBindingOwner.Guid
+            Get
+                Return m_BindingOwnerGuid
+            End Get
+        End Property
+
+        Public ReadOnly Property BindingManager As IP2ResourceBindingManager
+            Get
+                Return m_BindingManager
+            End Get
+        End Property
+
+        Public ReadOnly Property ConfigurationDataHandler As IP2ResourceConfigurationDataHandler Implements IIP2Resource.ConfigurationDataHandler
+            Get
+                Return m_ConfigurationDataHandler
+            End Get
+        End Property
+
+        Protected Overrides Sub InternalSetupResource()
+            MyBase.InternalSetupResource()
+            TryRefreshBinding(BacnetMultiSensorInputBindingName)
+            TryRefreshBinding(BacnetMultiSensorInputReliabilityBindingName)
+        End Sub
+
+        Public Overrides Sub Delete()
+            BindingManager.UnregisterBindings()
+            MyBase.Delete()
+        End Sub
+
+        Protected Overrides Sub GetObjectData(info As SerializationInfo, context As StreamingContext)
+            MyBase.GetObjectData(info, context)
+            info.AddValue(NameOf(m_BindingOwnerGuid), m_BindingOwnerGuid)
+        End Sub
+
+        Protected Overrides Sub SetObjectData(info As SerializationInfo)
+            MyBase.SetObjectData(info)
+            Dim bindingScopeName As String = Nothing
+            SerializationTools.TryGetElementInSerializationInfo(info, NameOf(m_BindingOwnerGuid), bindingScopeName, String.Empty)
+            If Not String.IsNullOrEmpty(bindingScopeName) Then
+                m_BindingOwnerGuid = bindingScopeName
+            End If
+        End Sub
+
+        Public Function ProvideWriteRequests() As List(Of IP2ConfigurationRequest) Implements IIP2Resource.ProvideWriteRequests
+            Dim writeRequests As New List(Of IP2ConfigurationRequest)
+            Dim deviceConfigurationRequest As IP2ConfigurationRequest = Me.CreateDeviceConfigurationWriteRequest()
+            If deviceConfigurationRequest IsNot Nothing Then
+                writeRequests.Add(deviceConfigurationRequest)
+            End If
+            Return writeRequests
+        End Function
+
+        Public Function ProvideReadRequests() As List(Of IP2ConfigurationRequest) Implements IIP2Resource.ProvideReadRequests
+            Dim readRequests As New List(Of IP2ConfigurationRequest)
+            Dim deviceConfigurationRequest As IP2ConfigurationRequest = Me.CreateDeviceConfigurationReadRequest()
+            If deviceConfigurationRequest IsNot Nothing Then
+                readRequests.Add(deviceConfigurationRequest)
+            End If
+            Return readRequests
+        End Function
+
+        Public Function ProvideDeleteRequests() As List(Of IP2ConfigurationRequest) Implements IIP2Resource.ProvideDeleteRequests
+            Dim deleteRequests As New List(Of IP2ConfigurationRequest)
+            Dim deviceConfigurationDeleteRequest As IP2ConfigurationRequest = Me.CreateDeviceConfigurationDeleteRequest()
+            If deviceConfigurationDeleteRequest IsNot Nothing Then
+                deleteRequests.Add(deviceConfigurationDeleteRequest)
+            End If
+            Return deleteRequests
+        End Function
+
+#Region "Bindings"
+        Public Sub SetupBacnetMultiSensorInputBinding(binding As ControlElementBinding)
+            ' Initial synchronization copies the multi sensor input's state into the BACnet object.
+            binding.InitDirection.Value = BindingSynchronizationDirection.FromBToA
+            binding.ElementA.Value = GetBindingPath("WriteBacnet")
+            binding.ElementB.Value = GetBindingPath("WriteMultiSensorInput")
+            binding.SyncAToB.Value = CreateControlElementSynchronization()
+            binding.SyncBToA.Value = CreateControlElementSynchronization()
+        End Sub
+
+        Public Sub SetupBacnetMultiSensorInputReliabilityBinding(binding As PropertyBinding)
+            ' Reliability only flows from the multi sensor input to the BACnet object.
+            binding.InitDirection.Value = BindingSynchronizationDirection.FromBToA
+            binding.ElementA.Value = String.Format("{0}/reliability", GetBindingPath("WriteBacnet").TrimEnd("/"c, "\"c))
+            binding.ElementB.Value = String.Format("{0}/reliability", GetBindingPath("WriteMultiSensorInput").TrimEnd("/"c, "\"c))
+            binding.SyncAToB.Value = Nothing
+            Dim synchronization As New PropertySynchronization()
+            synchronization.Triggers.Value.Add(New BindingSynchronizationOnChangeTrigger())
+            binding.SyncBToA.Value = synchronization
+        End Sub
+
+        Private Function GetBindingPath(requestName As String) As String
+            Dim componentRequest = DeviceRestComponent.GetComponentRequestFromObject(DevicePlatform, Me, requestName)
+            Dim formattedUri = DeviceRestComponent.FormatParameters(componentRequest.Uri, FormatParameters)
+            Return DeviceRestComponent.MakeAbsoluteUri(formattedUri)
+        End Function
+
+        Private Function CreateControlElementSynchronization() As ControlElementSynchronization
+            Dim synchronization As New ControlElementSynchronization()
+            synchronization.Options.Value.SyncPriorities.Value = True
+            synchronization.Options.Value.SyncOutOfService.Value = True
+            synchronization.Triggers.Value.Add(New BindingSynchronizationOnChangeTrigger())
+            Return synchronization
+        End Function
+
+        Private Function TryRefreshBinding(name As String) As Boolean
+            ' Not built while deserializing or before a module exists: the module supplies the URI
+            ' parameters.
+            If InDeserializationProcess Then Return False
+            If GetModuleResource() Is Nothing Then Return False
+            Select Case name
+                Case BacnetMultiSensorInputBindingName
+                    BindingManager.RegisterBinding(name, GetType(ControlElementBinding), Sub(a) SetupBacnetMultiSensorInputBinding(CType(a, ControlElementBinding)))
+                Case BacnetMultiSensorInputReliabilityBindingName
+                    BindingManager.RegisterBinding(name, GetType(PropertyBinding), Sub(a) SetupBacnetMultiSensorInputReliabilityBinding(CType(a, PropertyBinding)))
+                Case Else
+                    Throw New ArgumentException(String.Format("Unsupported binding name: {0}", name))
+            End Select
+            BindingManager.SetupBinding(name)
+            Return True
+        End Function
+#End Region
+
+        ''' <summary>
+        ''' Device representation of an input type, as in the multi sensor input URIs and import
+        ''' keys: "sensor-temperature", "sensor-illuminance", "remote-temperature", "sensor-motion".
+        ''' </summary>
+        Public Shared Function GetInputTypeEnumDeviceRepresentation(inputType As IPMultiSensorInputType) As String
+            Select Case inputType
+                Case IPMultiSensorInputType.SensorTemperature
+                    Return "sensor-temperature"
+                Case IPMultiSensorInputType.SensorIlluminance
+                    Return "sensor-illuminance"
+                Case IPMultiSensorInputType.RemoteTemperature
+                    Return "remote-temperature"
+                Case IPMultiSensorInputType.SensorMotion
+                    Return "sensor-motion"
+                Case Else
+                    Throw New InvalidOperationException(String.Format("Unsupported {0}: {1}", NameOf(inputType), inputType))
+            End Select
+        End Function
+    End Class
+End Namespace
