@@ -82,8 +82,8 @@ Namespace Configuration.IP2.Synchronization
                 propertyAttributes.AddAttribute(networkValueResource.ReportableTrendLogImage, New JsonVisibleAttribute(False))
                 ' GenerateTrendLog can be Nothing, so it is hidden only when present. The other
                 ' hidden properties are used without a check.
-                If networkValueResource.GenerateTrendLog IsNot Nothing Then
-                    propertyAttributes.AddAttribute(networkValueResource.GenerateTrendLog, New JsonVisibleAttribute(False))
+                If networkValueResource.GenerateTrendLogProperty IsNot Nothing Then
+                    propertyAttributes.AddAttribute(networkValueResource.GenerateTrendLogProperty, New JsonVisibleAttribute(False))
                 End If
 
                 'Manage Naming Difference

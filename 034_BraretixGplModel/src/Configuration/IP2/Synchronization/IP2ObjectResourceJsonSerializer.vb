@@ -22,8 +22,8 @@ Namespace Configuration.IP2.Synchronization
                 propertyAttributes.AddAttribute(resource.Tags, New JsonVisibleAttribute(False))
 
                 ' GenerateTrendLog can be Nothing, so its attribute is added only when it exists.
-                If resource.GenerateTrendLog IsNot Nothing Then
-                    propertyAttributes.AddAttribute(resource.GenerateTrendLog, New JsonVisibleAttribute(False))
+                If resource.GenerateTrendLogProperty IsNot Nothing Then
+                    propertyAttributes.AddAttribute(resource.GenerateTrendLogProperty, New JsonVisibleAttribute(False))
                 End If
 
                 propertyAttributes.AddAttribute(resource.ObjectName, New JsonPropertyNameAttribute("object-name"))
@@ -53,13 +53,13 @@ Namespace Configuration.IP2.Synchronization
 
             ' GenerateTrendLog is hidden from regular mapping but is still read back from the
             ' "General" section. A missing entry leaves the current value.
-            If ObjectToRead.GenerateTrendLog IsNot Nothing Then
+            If ObjectToRead.GenerateTrendLogProperty IsNot Nothing Then
                 ' Parent is the JProperty that holds the token. The ?. operator gives Nothing when
                 ' the path is absent.
-                Dim trendLogProperty As JProperty = rootNode.SelectToken(String.Concat("General.", AttributeResolver.GetJsonPropertyName(ObjectToRead.GenerateTrendLog)))?.Parent
+                Dim trendLogProperty As JProperty = rootNode.SelectToken(String.Concat("General.", AttributeResolver.GetJsonPropertyName(ObjectToRead.GenerateTrendLogProperty)))?.Parent
 
                 If trendLogProperty IsNot Nothing Then
-                    ObjectToRead.GenerateTrendLog.Value = trendLogProperty.Value
+                    ObjectToRead.GenerateTrendLogProperty.Value = trendLogProperty.Value
                 End If
             End If
         End Sub
