@@ -5,7 +5,7 @@ Namespace Configuration.IP2.Synchronization
     ''' lookups from these attributes, so renaming one here changes what the reader looks for.
     ''' </summary>
     Public Class IP2ModbusDeviceResourceJsonAttributeProvider
-        Inherits Braretix.Gpl.Model.Configuration.IP.IPResourceJsonAttributeProvider
+        Inherits IPResourceJsonAttributeProvider
 
         Public Sub New()
         End Sub

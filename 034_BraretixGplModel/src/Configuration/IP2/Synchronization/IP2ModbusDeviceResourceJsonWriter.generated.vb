@@ -8,7 +8,7 @@ Namespace Configuration.IP2.Synchronization
     ''' </summary>
     <Braretix.Shared.Properties.ObjectAttributeProviderAttribute(GetType(IP2ModbusRS485NetworkResourceJsonAttributeProvider))> _
     Public Class IP2ModbusRS485NetworkResourceJsonWriter
-        Inherits Braretix.Gpl.Model.Configuration.IP.Synchronization.IPResourceJsonWriter
+        Inherits IPResourceJsonWriter
 
         '/////////////////////////////////////////////////////////////////////////
         ' Constructor
