@@ -501,7 +501,7 @@ Public Class IP2SynchronizationManager
     Private Sub UpdateDeviceConfiguration(manager As SynchronizationManager, syncTask As SynchronizationTaskInfo)
         ' A new writer is created for each task. Only the compilation output is carried to the
         ' program update, through m_CompilationOutput.
-        Dim writer = New Braretix.Gpl.Model.Configuration.IP2.IP2ConfigurationWriter(Platform, manager.ResourceManager.Project)
+        Dim writer = New IP2ConfigurationWriter(Platform, manager.ResourceManager.Project)
 
         'For schedules and calendars, we do not care of any priority/priority changes so force configuration overwrite
         If CType(SendSchedulesParameter.GetEffectiveValue(FirstSynchronizationParameter.Value), Boolean) Then
@@ -531,7 +531,7 @@ Public Class IP2SynchronizationManager
 
     Private Sub UpdateDeviceProgram(manager As SynchronizationManager, syncTask As SynchronizationTaskInfo)
         'Create a device configuration writer
-        Dim writer = New Braretix.Gpl.Model.Configuration.IP2.IP2ConfigurationWriter(Platform, manager.ResourceManager.Project, m_CompilationOutput)
+        Dim writer = New IP2ConfigurationWriter(Platform, manager.ResourceManager.Project, m_CompilationOutput)
 
         'Writes the program code only if any is available
         If writer.IncludeCompilationOutput Then
@@ -549,7 +549,7 @@ Public Class IP2SynchronizationManager
 
     Private Sub StopProgram(manager As SynchronizationManager, syncTask As SynchronizationTaskInfo)
         'Create a device configuration writer
-        Dim writer = New Braretix.Gpl.Model.Configuration.IP2.IP2ConfigurationWriter(Platform, manager.ResourceManager.Project)
+        Dim writer = New IP2ConfigurationWriter(Platform, manager.ResourceManager.Project)
 
         'Stop program
         writer.StopProgram()
@@ -557,7 +557,7 @@ Public Class IP2SynchronizationManager
 
     Private Sub RestartProgram(manager As SynchronizationManager, syncTask As SynchronizationTaskInfo)
         'Create a device configuration writer
-        Dim writer = New Braretix.Gpl.Model.Configuration.IP2.IP2ConfigurationWriter(Platform, manager.ResourceManager.Project)
+        Dim writer = New IP2ConfigurationWriter(Platform, manager.ResourceManager.Project)
 
         'Restarts program
         writer.RestartProgram()
@@ -702,7 +702,7 @@ Public Class IP2SynchronizationManager
     ''' <param name="manager">The synchronization manager</param>
     ''' <param name="syncTask">The current syncrhonization task</param>
     Private Sub OnUploadConfiguration(manager As SynchronizationManager, syncTask As SynchronizationTaskInfo)
-        Dim reader = New Braretix.Gpl.Model.Configuration.IP2.IP2ConfigurationReader(Platform, manager.ResourceManager.Project)
+        Dim reader = New IP2ConfigurationReader(Platform, manager.ResourceManager.Project)
 
         syncTask.RunResult.AppendLineToLog("Analyzing configuration...")
 
