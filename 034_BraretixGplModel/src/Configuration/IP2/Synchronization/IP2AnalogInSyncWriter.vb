@@ -273,7 +273,7 @@ Namespace Configuration.IP2.Synchronization
         ''' </summary>
         Protected Overrides Function GetRequestsToPackage() As List(Of IP2ConfigurationRequest)
             'packaging order is critical, hence the use of collection initializer
-            Dim requests As New List(Of IP.Synchronization.IP2ConfigurationRequest) From {
+            Dim requests As New List(Of IP2ConfigurationRequest) From {
                 GetHardwareIOModuleWriteRequest(),
                 GetHardwareIOWriteRequest(),
                 GetBacnetWriteRequest()
@@ -573,7 +573,7 @@ Namespace Configuration.IP2.Synchronization
         ''' </summary>
         Protected Overrides Function GetRequestsToPackage() As List(Of IP2ConfigurationRequest)
             'packaging order is critical, hence the use of collection initializer
-            Dim requests As New List(Of IP.Synchronization.IP2ConfigurationRequest) From {
+            Dim requests As New List(Of IP2ConfigurationRequest) From {
                 GetHardwareIOModuleWriteRequest(),
                 GetHardwareIOWriteRequest(),
                 GetBacnetWriteRequest()
@@ -654,7 +654,7 @@ Namespace Configuration.IP2.Synchronization
         ''' </summary>
         Protected Overrides Function GetRequestsToPackage() As List(Of IP2ConfigurationRequest)
             'packaging order is critical, hence the use of collection initializer
-            Dim requests As New List(Of IP.Synchronization.IP2ConfigurationRequest) From {
+            Dim requests As New List(Of IP2ConfigurationRequest) From {
                 GetHardwareIOModuleWriteRequest(),
                 GetHardwareIOWriteRequest(),
                 GetBacnetWriteRequest()

@@ -59,7 +59,7 @@ Namespace Configuration.IP2.Synchronization
                 ' An unconfigured resource only takes its name from the JSON; every property below
                 ' is skipped for it.
                 Case Not ObjectToRead.IsConfigured : Return prop Is ObjectToRead.ObjectName
-                Case prop Is ObjectToRead.ObjectUnit : Return ObjectToRead.ObjectType = Bacnet.ObjectType.analogInput
+                Case prop Is ObjectToRead.ObjectUnit : Return ObjectToRead.ObjectType = Network.Data.Bacnet.ObjectType.analogInput
                 ' Depends on SignalInterpretation already holding the JSON value, which is why it
                 ' is read first.
                 Case prop Is ObjectToRead.ThermistorType : Return ObjectToRead.SignalInterpretation.Value = CFGIP.BacnetIPInputSignalInterpretation.ThermistorUnit
@@ -132,7 +132,7 @@ Namespace Configuration.IP2.Synchronization
                     realValue = Single.NaN
                 Else
                     Select Case ObjectToRead.ObjectType
-                        Case Bacnet.ObjectType.binaryInput
+                        Case Network.Data.Bacnet.ObjectType.binaryInput
                             ' Binary inputs store the boolean as a number, e.g. true -> 1, false
                             ' -> 0.
                             realValue = If(Convert.ToBoolean(defaultValue), 1, 0)
@@ -172,17 +172,17 @@ Namespace Configuration.IP2.Synchronization
             Select Case ObjectToRead.ObjectType
 
                 'Object type unit
-                Case Bacnet.ObjectType.analogInput
+                Case Network.Data.Bacnet.ObjectType.analogInput
                     ' The analog format is derived from the unit, so ObjectUnit must already be
                     ' read.
                     ReadFormatFromObjectUnit(ObjectToRead.ObjectUnit.Value)
 
                 'Object type binary
-                Case Bacnet.ObjectType.binaryInput
+                Case Network.Data.Bacnet.ObjectType.binaryInput
                     ReadFormatFromTrueAndFalseTexts(ReadTrueAndFalseTexts(rootNode))
 
                 'Object type state
-                Case Bacnet.ObjectType.multiStateInput
+                Case Network.Data.Bacnet.ObjectType.multiStateInput
                     ReadFormatFromStateTexts(ReadStateTexts(rootNode))
 
             End Select
@@ -251,12 +251,12 @@ Namespace Configuration.IP2.Synchronization
 
             Select Case ObjectToRead.ObjectType
 
-                Case Bacnet.ObjectType.analogInput
+                Case Network.Data.Bacnet.ObjectType.analogInput
                     ' An existing format is replaced only when it is of a kind this object type
                     ' produces; any other kind is kept.
                     Return TypeOf ObjectToRead.ResourceFormat Is EngineeringUnitsFormat
 
-                Case Bacnet.ObjectType.binaryInput, Bacnet.ObjectType.multiStateInput
+                Case Network.Data.Bacnet.ObjectType.binaryInput, Network.Data.Bacnet.ObjectType.multiStateInput
                     Return TypeOf ObjectToRead.ResourceFormat Is BooleanFormat OrElse TypeOf ObjectToRead.ResourceFormat Is EnumFormat
 
                 Case Else

@@ -43,7 +43,7 @@ Namespace Configuration.IP2.Synchronization
                 ' Unconfigured resources send their name and signal interpretation only. The
                 ' reader likewise accepts signal interpretation for them.
                 Case Not ObjectToWrite.IsConfigured : Return prop Is ObjectToWrite.ObjectName OrElse prop Is ObjectToWrite.SignalInterpretation
-                Case prop Is ObjectToWrite.ObjectUnit : Return ObjectToWrite.ObjectType = Bacnet.ObjectType.analogInput
+                Case prop Is ObjectToWrite.ObjectUnit : Return ObjectToWrite.ObjectType = Network.Data.Bacnet.ObjectType.analogInput
                 ' Same rule as the reader, so a thermistor type is only exchanged for
                 ' ThermistorUnit.
                 Case prop Is ObjectToWrite.ThermistorType : Return ObjectToWrite.SignalInterpretation.Value = CFGIP.BacnetIPInputSignalInterpretation.ThermistorUnit
@@ -87,11 +87,11 @@ Namespace Configuration.IP2.Synchronization
             Dim jsonPath = AttributeResolver.GetJsonPropertyName(ObjectToWrite.Default)
             Dim defaultValue As Object
             Select Case ObjectToWrite.ObjectType
-                Case Bacnet.ObjectType.binaryInput
+                Case Network.Data.Bacnet.ObjectType.binaryInput
                     ' Any non-zero default is written as true. NaN also compares unequal to zero,
                     ' so it is written as true.
                     defaultValue = ObjectToWrite.Default.Value <> 0.0F
-                Case Bacnet.ObjectType.multiStateInput
+                Case Network.Data.Bacnet.ObjectType.multiStateInput
                     ' CInt rounds to the nearest even integer on ties, e.g. 2.5 -> 2. A NaN
                     ' default throws OverflowException.
                     defaultValue = CInt(ObjectToWrite.Default.Value)

@@ -109,7 +109,7 @@ Namespace Configuration.IP2.Synchronization
                     realValue = Single.NaN
                 Else
                     Select Case ObjectToRead.ObjectType
-                        Case Bacnet.ObjectType.binaryOutput
+                        Case Network.Data.Bacnet.ObjectType.binaryOutput
                             ' Binary outputs store the boolean as a number, e.g. true -> 1, false
                             ' -> 0.
                             realValue = If(Convert.ToBoolean(defaultValue), 1, 0)
@@ -163,13 +163,13 @@ Namespace Configuration.IP2.Synchronization
             Select Case ObjectToRead.ObjectType
 
                 'Object type unit
-                Case Bacnet.ObjectType.analogOutput
+                Case Network.Data.Bacnet.ObjectType.analogOutput
                     ' The analog format is derived from the unit, so ObjectUnit must already be
                     ' read.
                     ReadFormatFromObjectUnit(ObjectToRead.ObjectUnit.Value)
 
                 'Object type binary
-                Case Bacnet.ObjectType.binaryOutput
+                Case Network.Data.Bacnet.ObjectType.binaryOutput
                     ReadFormatFromTrueAndFalseTexts(ReadTrueAndFalseTexts(rootNode))
 
             End Select
@@ -189,12 +189,12 @@ Namespace Configuration.IP2.Synchronization
 
             Select Case ObjectToRead.ObjectType
 
-                Case Bacnet.ObjectType.analogOutput
+                Case Network.Data.Bacnet.ObjectType.analogOutput
                     ' An existing format is replaced only when it is of a kind this output type
                     ' produces; other kinds are kept. No multi-state case exists here.
                     Return TypeOf ObjectToRead.ResourceFormat Is EngineeringUnitsFormat
 
-                Case Bacnet.ObjectType.binaryOutput
+                Case Network.Data.Bacnet.ObjectType.binaryOutput
                     Return TypeOf ObjectToRead.ResourceFormat Is BooleanFormat OrElse TypeOf ObjectToRead.ResourceFormat Is EnumFormat
 
                 Case Else

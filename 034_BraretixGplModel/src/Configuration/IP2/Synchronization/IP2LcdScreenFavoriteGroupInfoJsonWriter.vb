@@ -55,12 +55,12 @@ Namespace Configuration.IP2.Synchronization
             If owner IsNot Nothing Then
                 ' The group is looked up by this info's name. If no group has that name, nothing
                 ' is written.
-                Dim favoritesGroup As IP.FavoriteGroup = owner.ResourceManager.Favorites.Groups(ObjectToWrite.Name.Value)
+                Dim favoritesGroup As FavoriteGroup = owner.ResourceManager.Favorites.Groups(ObjectToWrite.Name.Value)
                 If favoritesGroup IsNot Nothing Then
 
                     Dim favoritesArray As JArray = New JArray()
 
-                    For Each favoriteInfo As IP.Favorite In favoritesGroup.Favorites
+                    For Each favoriteInfo As Favorite In favoritesGroup.Favorites
                         If favoriteInfo.Resource.Value.IsConfigured Then
 
                             ' A resource that is not an IIP2FavoriteUriProvider yields Nothing
