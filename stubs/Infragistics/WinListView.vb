@@ -141,6 +141,12 @@ Namespace Infragistics.Win.UltraWinListView
         Public Sub BringIntoView()
             If m_Item IsNot Nothing Then m_Item.EnsureVisible()
         End Sub
+        ''' <summary>The list view the item belongs to; Nothing until it is added to one.</summary>
+        Public ReadOnly Property Control As UltraListView
+            Get
+                Return m_View
+            End Get
+        End Property
     End Class
 
     Public Class UltraListViewItemsCollection

@@ -229,7 +229,7 @@ Public Class EnumEditorItem
   ''' </summary>
   Public Overrides Function ToString() As String
     Select Case DisplayMode
-      Case EnumDisplayMode.MachineName
+      Case EnumDisplayMode.Name
         Return Name
       Case EnumDisplayMode.Index
         Return CStr(NumericValue)

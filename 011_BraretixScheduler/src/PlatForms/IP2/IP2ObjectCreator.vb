@@ -25,7 +25,7 @@ Namespace PlatForms.IP2
 
             ' Only RestDeviceStatus.Online counts as online. Without refresh the state may be
             ' stale.
-            Return Device.GetService(Of RestDeviceInformationService)().State = RestDeviceStatus.Online
+            Return Device.GetService(Of RestDeviceInformationService)().State = RestDeviceStatus.Operational
         End Function
     End Class
 End Namespace

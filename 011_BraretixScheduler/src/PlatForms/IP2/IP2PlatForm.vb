@@ -44,8 +44,8 @@ Public Class IP2PlatForm
     ''' </summary>
     Protected Overrides Function IsDeviceConfigOnline(refresh As Boolean) As Boolean
         If refresh Then
-            Device.GetService(Of RestDeviceInformationService)().RefreshState()
-            DeviceIsConfigOnline = Device.GetService(Of RestDeviceInformationService)().State = RestDeviceStatus.Online
+            Device.GetService(Of V2.IP.RestDeviceInformationService)().RefreshState()
+            DeviceIsConfigOnline = Device.GetService(Of V2.IP.RestDeviceInformationService)().State = RestDeviceStatus.Operational
         End If
 
         Return DeviceIsConfigOnline

@@ -47,6 +47,11 @@ Namespace UI.Enums
         ''' Neither a schedule nor a calendar is shown.
         ''' </summary>
         NoneType = -1
+
+        ''' <summary>
+        ''' Date-range mode: the schedule's items get their date status set.
+        ''' </summary>
+        DateRangeType = 2
     End Enum
 
 End Namespace

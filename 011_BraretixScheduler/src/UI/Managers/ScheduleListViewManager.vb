@@ -177,7 +177,7 @@ Public Class ScheduleListViewManager
     ''' Saved items of any other data type never match.
     ''' </summary>
     Protected Overrides Function IsSameModelDataCombinaison(ByVal value As Opeartions.GenericSavedItem(Of ListViewManager, SpecialDayEventItem)) As Boolean
-        If value.ModelDataType = DataType.Schedule Then
+        If value.ModelDataType = ControlType.ScheduleType Then
             Return Me.Application.ScheduleManager.Schedule.Index = value.ModelDataIndex
         Else
             Return False
@@ -225,8 +225,8 @@ Public Class ScheduleListViewManager
     ''' </summary>
     Protected Overrides Sub UpdateAppointmentValues()
         If IsDataConvertible(Me.Application.ScheduleManager.Schedule) AndAlso
-           Tool.RunTime.EventAgents(DataType.Schedule).IsValidKey(Me.Application.ScheduleManager.Schedule.EventAgentKey) Then
-            Dim Type = Tool.RunTime.EventAgents(DataType.Schedule)(Me.Application.ScheduleManager.Schedule.EventAgentKey).GetValueType
+           Tool.RunTime.IsValidTypeKey(ControlType.ScheduleType, Me.Application.ScheduleManager.Schedule.EventAgentKey) Then
+            Dim Type = Tool.RunTime.EventAgents(ControlType.ScheduleType)(Me.Application.ScheduleManager.Schedule.EventAgentKey).GetValueType
             Dim limits = Tool.Convert.GetValidValueRegion(Type)
             Dim value As Double
             Dim realValue As Object

@@ -210,7 +210,7 @@ Public Class BacnetIPCalendar
             Throw New InvalidOperationException(String.Format("Calendar {0} is missing from device", Index + 1))
         End If
         Me.m_BacnetObject.Name = Me.Name
-        Me.m_BacnetObject.ObjectName = Me.Name
+        Me.m_BacnetObject.ObjectNameProperty.Value = Me.Name
 
         ' The device date list is replaced as a whole, not merged.
         Me.m_BacnetObject.DateList.Clear()

@@ -426,7 +426,7 @@ Namespace Model.Data.IP
             Dim specialEvents As Braretix.Network.Data.Bacnet.SpecialEvent() = GetBacnetSpecialEventToWrite()
 
             ' Updates the name
-            m_BacnetObject.ObjectName = Name
+            m_BacnetObject.ObjectNameProperty.Value = Name
             m_BacnetObject.Name = Name
 
             ' Updates the Effective period 
