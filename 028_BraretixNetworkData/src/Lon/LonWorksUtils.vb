@@ -17,7 +17,7 @@ Namespace Lon
             Dim lonworksPath As String = CStr(My.Computer.Registry.GetValue(LonWorksPathKeyPath, LonWorksPathValueName, String.Empty))
             If String.IsNullOrEmpty(lonworksPath) Then
                 ' e.g. a system folder of C:\Windows\System32 gives C:\LonWorks.
-                Return Path.Combine(Path.GetPathRoot(Environment.SystemDirectory), DefaultLonworksLocation)
+                Return Path.Combine(Path.GetPathRoot(Path.GetFullPath(Environment.SystemDirectory & Path.DirectorySeparatorChar)), DefaultLonworksLocation)
             End If
             Return lonworksPath
         End Function
