@@ -183,6 +183,15 @@ Namespace Infragistics.Win.Misc
         Public ReadOnly Property ContentPadding As New GroupBoxContentPadding()
     End Class
 
+    ' The designer's BeginInit/EndInit of the group box.
+    Partial Public Class UltraGroupBox
+        Implements ISupportInitialize
+        Public Sub BeginInit() Implements ISupportInitialize.BeginInit
+        End Sub
+        Public Sub EndInit() Implements ISupportInitialize.EndInit
+        End Sub
+    End Class
+
     ''' <summary>Shows a control as a popup.</summary>
     Public Class UltraPopupControlContainer
         Inherits Component
