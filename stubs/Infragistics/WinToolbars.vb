@@ -378,7 +378,12 @@ Namespace Infragistics.Win.UltraWinToolbars
 
         ''' <summary>A copy of this tool; cloneNewInstance asks for a new instance of the key.</summary>
         Protected Overridable Function Clone(cloneNewInstance As Boolean) As ToolBase
-            Dim t = DirectCast(Activator.CreateInstance(Me.GetType(), Key), ToolBase)
+            ' A derived tool without a (key) constructor is cloned as the tool type it derives from.
+            Dim type = Me.GetType()
+            While type.GetConstructor({GetType(String)}) Is Nothing
+                type = type.BaseType
+            End While
+            Dim t = DirectCast(Activator.CreateInstance(type, Key), ToolBase)
             t.InitializeFrom(Me, cloneNewInstance)
             Return t
         End Function
