@@ -796,7 +796,7 @@ Namespace Infragistics.Win.UltraWinSchedule
         End Sub
         Public Property CalendarInfo As UltraCalendarInfo
             Get
-                If m_Info Is Nothing Then CalendarInfo = New UltraCalendarInfo()
+                If m_Info Is Nothing Then Me.CalendarInfo = New UltraCalendarInfo()
                 Return m_Info
             End Get
             Set(value As UltraCalendarInfo)

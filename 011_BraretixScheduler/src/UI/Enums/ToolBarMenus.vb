@@ -44,13 +44,16 @@ Namespace UI.Enums
         CalendarType = 1
 
         ''' <summary>
-        ''' Neither a schedule nor a calendar is shown.
+        ''' Neither a schedule nor a calendar is shown. Every member needs a Tool attribute for the
+        ''' tools constructor; this one is a hidden (special) tool.
         ''' </summary>
+        <Tool(ControlType.NoneType, "None", ToolIds.ControlType, GetType(ButtonTool), True)> _
         NoneType = -1
 
         ''' <summary>
-        ''' Date-range mode: the schedule's items get their date status set.
+        ''' Date-range mode: the schedule's items get their date status set. A hidden (special) tool.
         ''' </summary>
+        <Tool(ControlType.DateRangeType, "Date Range", ToolIds.ControlType, GetType(ButtonTool), True)> _
         DateRangeType = 2
     End Enum
 
