@@ -1,0 +1,25 @@
+Imports System.Windows.Forms
+Imports Infragistics.Win.UltraWinToolbars
+
+''' <summary>The Scheduler's main window (part 011) as its start opens it after the server dialog.</summary>
+Public Class SchedulerStartTests
+
+    <Fact>
+    Public Sub MainWindowBuildsItsMenusFromTheToolEnums()
+        ' As the program's Main does before it starts the application.
+        Braretix.Scheduler.SchedulerApplicationRuntimeManager.InitializeDll(New String() {}, True)
+        Using form As New Braretix.Scheduler.Main()
+            form.Show()
+            Application.DoEvents()
+            Dim manager As UltraToolbarsManager = Braretix.Scheduler.SchedulerApplication.Instance.ToolBarsManager
+            ' The Control Type menu's state buttons: every member of its enum must make a tool.
+            Assert.True(manager.Tools.Exists("ScheduleType"))
+            Assert.True(manager.Tools.Exists("CalendarType"))
+            ' The menu bar gets its own instances of the File, Edit, View and Help menus.
+            Dim menuBar = manager.Toolbars.Cast(Of UltraToolbar)().Single(Function(t) t.IsMainMenuBar)
+            Assert.True(menuBar.Tools.Count >= 4)
+            form.Close()
+        End Using
+    End Sub
+
+End Class
