@@ -12,6 +12,7 @@ Namespace Configuration.IP
         <Description("Analog 0 - 10 V")> Analog0To10Volts
         <Description("Analog 0 - 20 mA")> Analog0To20Milliamps
         <Description("Floating")> Floating
+        <Description("Toggle On/Off Impulse")> ToggleOnOffImpulse
     End Enum
 
     ''' <summary>
