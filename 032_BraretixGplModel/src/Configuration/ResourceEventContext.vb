@@ -7,6 +7,7 @@ Public Enum ResourceEventContext
     ResourceCollection = 0
     ResourceActive = 1
     ResourceIndex = 2
+    ConfigFileLoading = 3
 
 End Enum
 End Namespace

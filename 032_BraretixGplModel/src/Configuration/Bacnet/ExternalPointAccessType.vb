@@ -25,6 +25,10 @@ Public Enum ExternalPointAccessType
     ReceiveBroadcastCOV
     <Description("Send Local Broadcast COV")>
     SendLocalBroadcastCOV
+    ReadWithPriority
+    RecurrentTrigger
+    WriteOnceOnDefault
+    NoService
 
 End Enum
 End Namespace

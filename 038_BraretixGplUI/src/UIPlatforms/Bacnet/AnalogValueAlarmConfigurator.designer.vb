@@ -123,7 +123,7 @@ Partial Class AnalogValueAlarmConfigurator
         Me.npeDeadband.Size = New System.Drawing.Size(379, 25)
         Me.npeDeadband.TabIndex = 10
         Me.npeDeadband.UnitsChangeable = False
-        Me.npeDeadband.UnitsDisplayMode = Braretix.Network.Win.UnitsDisplayMode.PropertyGridDisabled
+        Me.npeDeadband.UnitsDisplayMode = Braretix.Network.Win.UnitsDisplayMode.Hidden
         '
         'epeNotificationClass
         '

@@ -77,7 +77,7 @@ Partial Class BacnetObjectSetValueForm
         Me.npeAnalog.RangeVisible = False
         Me.npeAnalog.Size = New System.Drawing.Size(300, 25)
         Me.npeAnalog.TabIndex = 2
-        Me.npeAnalog.UnitsDisplayMode = Braretix.Network.Win.UnitsDisplayMode.DisplayedUnits
+        Me.npeAnalog.UnitsDisplayMode = Braretix.Network.Win.UnitsDisplayMode.ShortName
         '
         'npeWritePriority
         '
@@ -89,7 +89,7 @@ Partial Class BacnetObjectSetValueForm
         Me.npeWritePriority.PropertyName = "Write priority:"
         Me.npeWritePriority.Size = New System.Drawing.Size(300, 25)
         Me.npeWritePriority.TabIndex = 3
-        Me.npeWritePriority.UnitsDisplayMode = Braretix.Network.Win.UnitsDisplayMode.DisplayedUnits
+        Me.npeWritePriority.UnitsDisplayMode = Braretix.Network.Win.UnitsDisplayMode.ShortName
         '
         'bpeOutOfService
         '

@@ -111,7 +111,7 @@ Public Class BacnetObjectSetValueForm
 
             ' With NoUnits, the designer's DisplayedUnits mode is kept.
             If unit.Id <> EngineeringUnits.NoUnits Then
-                npeAnalog.UnitsDisplayMode = UnitsDisplayMode.BaseUnits
+                npeAnalog.UnitsDisplayMode = UnitsDisplayMode.ShortName
             End If
 
         End If
@@ -128,7 +128,7 @@ Public Class BacnetObjectSetValueForm
             ' when the point has a priority table.
             customEnumNull.NumericValue = Double.NaN
             customEnumNull.MemberName = "Null"
-            customEnumNull.DisplayMode = CustomEnumDisplayMode.Display
+            customEnumNull.DisplayMode = CustomEnumDisplayMode.CustomName
             epeMultiState.CustomEnumItems.Add(customEnumNull)
         End If
 
@@ -143,7 +143,7 @@ Public Class BacnetObjectSetValueForm
                     customEnumItem.NumericValue = .NumericValue
                     customEnumItem.MemberName = .TextValue
                 End With
-                customEnumItem.DisplayMode = CustomEnumDisplayMode.Display
+                customEnumItem.DisplayMode = CustomEnumDisplayMode.CustomName
                 epeMultiState.CustomEnumItems.Add(customEnumItem)
             End If
 
@@ -180,7 +180,7 @@ Public Class BacnetObjectSetValueForm
                         customEnumItem.NumericValue = .NumericValue - 1
                         customEnumItem.MemberName = .TextValue
                     End With
-                    customEnumItem.DisplayMode = CustomEnumDisplayMode.Display
+                    customEnumItem.DisplayMode = CustomEnumDisplayMode.CustomName
                     epeBinary.CustomEnumItems.Add(customEnumItem)
                 End If
             Next
@@ -428,7 +428,7 @@ Public Class BacnetObjectSetValueForm
     Public Class BacnetObjectSetValueParameters
 
         Private m_WritePriority As GenericBacnetProperty(Of Integer) = New GenericBacnetProperty(Of Integer)(Me, "WritePriority", Nothing)
-        Private m_AnalogValue As ScalarWithUnitsProperty = New ScalarWithUnitsProperty(Me, "AnalogValue", ScalarPropertyType.Float)
+        Private m_AnalogValue As ScalarWithUnitsProperty = New ScalarWithUnitsProperty(Me, "AnalogValue", ScalarPropertyType.Real32Bits)
         ''' <summary>
         ''' Holds 0 or 1 for the binary states, and a value above 1 for the Null item.
         ''' </summary>

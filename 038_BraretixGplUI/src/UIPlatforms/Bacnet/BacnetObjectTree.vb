@@ -128,14 +128,14 @@ Namespace UIPlatforms.Bacnet
                 ' uses generic code
                 ' total duplication on iUI platform , but Binary/Multistate...
                 Select Case CType(Container, IEnumerationEditable).EnumerationMode()
-                    Case EnumerationMode.BinaryOrMultiState, EnumerationMode.MultiState
+                    Case EnumerationMode.Binary, EnumerationMode.MultiValue
                         Using enumerationEditor As BacnetEnumerationEditorHelper = New BacnetEnumerationEditorHelper(CType(TreeManager, DisplayableResourceManager).Application, DirectCast(Resource, IEnumerationResource), CType(Container, BacnetResourceViewModel), New Global.Braretix.Network.Win.EnumPropertyEditor() With {
                                                .ObjectQuery = "EnumID",
                                                .ObjectToBind = CType(CType(Container, BacnetResourceViewModel).ModelResource, Object)
                                                }, New Global.Braretix.Network.Win.EnumPropertyEditor(), New System.Windows.Forms.LinkLabel)
                             ' Binary mode is used only for BinaryOrMultiState. Plain MultiState
                             ' runs the editor with binary mode off.
-                            enumerationEditor.BinaryMode = CType(Container, IEnumerationEditable).EnumerationMode() = EnumerationMode.BinaryOrMultiState
+                            enumerationEditor.BinaryMode = CType(Container, IEnumerationEditable).EnumerationMode() = EnumerationMode.Binary
                             enumerationEditor.Run()
                             ' The format is configured after the editor has run. The Using block
                             ' disposes the editor afterwards.

@@ -72,10 +72,10 @@ Namespace UIPlatforms.Bacnet
                 ' Binary and multi-state objects get a drop-down of states. Other object types
                 ' keep a plain numeric editor.
                 Select Case Resource.GetObjectType()
-                    Case BacnetObjectType.BinaryValue
+                    Case BacnetObjectType.Binary
                         p.AddAttribute(New CustomEnumProviderAttribute(Function() GetBinaryMembers()))
 
-                    Case BacnetObjectType.MultiStateValue
+                    Case BacnetObjectType.MultiState
                         p.AddAttribute(New CustomEnumProviderAttribute(Function() GetMultiStateMembers()))
 
                 End Select
@@ -86,8 +86,8 @@ Namespace UIPlatforms.Bacnet
 
             ' These two rows display but cannot be edited. The write loop still visits them and
             ' sends only if HasChanged is set.
-            Component.Properties.Item(GetDisplayName(CommandPriority.Emergency)).AddAttribute(New OperationalAttribute(False, PropertyOperationState.ReadOnly))
-            Component.Properties.Item(GetDisplayName(CommandPriority.PresentValue)).AddAttribute(New OperationalAttribute(False, PropertyOperationState.ReadOnly))
+            Component.Properties.Item(GetDisplayName(CommandPriority.ManualLifeSafety)).AddAttribute(New OperationalAttribute(False, PropertyOperationState.ReadOnly))
+            Component.Properties.Item(GetDisplayName(CommandPriority.Invalid)).AddAttribute(New OperationalAttribute(False, PropertyOperationState.ReadOnly))
 
         End Sub
 
@@ -121,7 +121,7 @@ Namespace UIPlatforms.Bacnet
 
         Private Function GetDisplayName(ByVal value As CommandPriority) As String
 
-            If value = CommandPriority.PresentValue Then
+            If value = CommandPriority.Invalid Then
                 Return "Present value"
             End If
 
@@ -185,7 +185,7 @@ Namespace UIPlatforms.Bacnet
 
             Dim helper As ReadPropertyHelper = Application.DevicePlatform.Device.GetService(Of IBacnetService)().CreateReadPropertyHelper()
 
-            helper.ThrowErrorMode = ReadPropertyErrorMode.ThrowError
+            helper.ThrowErrorMode = ReadPropertyErrorMode.ThrowIfAnyFailed
 
             Dim lst As Dictionary(Of PropertyIdentifier, Object) = Nothing
 
@@ -234,7 +234,7 @@ Namespace UIPlatforms.Bacnet
                 ' Levels above PresentValue come from the priority array at index priority minus
                 ' one, e.g. level 8 reads Priorities(7). The PresentValue row uses the
                 ' PresentValue property.
-                presentValue = If(priority > CommandPriority.PresentValue, DirectCast(priorityArrayValue.Priorities, PowerList(Of PriorityValue))(CInt(priority) - 1).EffectiveValue(), DirectCast(lst.Item(PropertyIdentifier.PresentValue), Object))
+                presentValue = If(priority > CommandPriority.Invalid, DirectCast(priorityArrayValue.Priorities, PowerList(Of PriorityValue))(CInt(priority) - 1).EffectiveValue(), DirectCast(lst.Item(PropertyIdentifier.PresentValue), Object))
 
                 ' A null or empty value becomes NaN, the same value the Null drop-down entry
                 ' carries.

@@ -149,7 +149,7 @@ Public Class BacnetResourceConfigurationManager
          Next
 
          'Learn the modules
-         Dim module_infos As List(Of Model.Platforms.Common.DeviceExtensionInfo) = New Model.Platforms.Bacnet.BacnetDeviceExtensionInfoManager(CType(Application.DevicePlatform, Model.Platforms.Bacnet.BacnetPlatform)).GetDeviceExtensionInfo(Model.Platforms.Common.DeviceExtensionType.LightAndSunblindModule)
+         Dim module_infos As List(Of Model.Platforms.Common.DeviceExtensionInfo) = New Model.Platforms.Bacnet.BacnetDeviceExtensionInfoManager(CType(Application.DevicePlatform, Model.Platforms.Bacnet.BacnetPlatform)).GetDeviceExtensionInfo(Model.Platforms.Common.DeviceExtensionType.LightAndSunblind)
          For Each ext_info As Model.Platforms.Common.DeviceExtensionInfo In module_infos
             ' Unavailable extensions get no module, so after a learn they have no entry at all.
             If ext_info.IsDeviceAvailable Then

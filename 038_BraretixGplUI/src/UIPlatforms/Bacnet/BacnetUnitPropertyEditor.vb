@@ -44,7 +44,7 @@ Public Partial Class BacnetUnitPropertyEditor
 
             ' Preview uses an auto-sized label, so only the combo modes are rebuilt for a new
             ' width.
-            If DisplayMode = PropertyEditorDisplayMode.Edit OrElse DisplayMode = PropertyEditorDisplayMode.Inspection Then
+            If DisplayMode = PropertyEditorDisplayMode.Standard OrElse DisplayMode = PropertyEditorDisplayMode.Readonly Then
                 BuildControl()
             End If
         End Set
@@ -218,9 +218,9 @@ Public Partial Class BacnetUnitPropertyEditor
         m_UnitTreeView = Nothing
 
         Select Case DisplayMode
-            Case PropertyEditorDisplayMode.Edit, PropertyEditorDisplayMode.Inspection
+            Case PropertyEditorDisplayMode.Standard, PropertyEditorDisplayMode.Readonly
                 BuildUltraComboEditor()
-            Case PropertyEditorDisplayMode.Preview
+            Case PropertyEditorDisplayMode.Label
                 BuildLabel()
         End Select
 
@@ -231,7 +231,7 @@ Public Partial Class BacnetUnitPropertyEditor
         m_UltraComboEditor = New UltraComboEditor
         m_UltraComboEditor.Site = Site
         m_UltraComboEditor.Anchor = AnchorStyles.Left Or AnchorStyles.Top
-        m_UltraComboEditor.ReadOnly = DisplayMode = PropertyEditorDisplayMode.Inspection
+        m_UltraComboEditor.ReadOnly = DisplayMode = PropertyEditorDisplayMode.Readonly
         m_UltraComboEditor.TabIndex = 1
         m_UltraComboEditor.Appearance.BackColor = Color.White
         m_UltraComboEditor.DropDownStyle = Infragistics.Win.DropDownStyle.DropDown
@@ -361,10 +361,10 @@ Public Partial Class BacnetUnitPropertyEditor
             End If
 
             Select Case DisplayMode
-                Case PropertyEditorDisplayMode.Edit, PropertyEditorDisplayMode.Inspection
+                Case PropertyEditorDisplayMode.Standard, PropertyEditorDisplayMode.Readonly
                     ' The combo is read-only in Inspection mode and also whenever the bound
                     ' property is read-only.
-                    m_UltraComboEditor.ReadOnly = BoundProperty.IsReadOnly OrElse DisplayMode = PropertyEditorDisplayMode.Inspection
+                    m_UltraComboEditor.ReadOnly = BoundProperty.IsReadOnly OrElse DisplayMode = PropertyEditorDisplayMode.Readonly
 
                     ' The stored value is an Integer ID converted to EngineeringUnits; CInt throws
                     ' if the value is not numeric.
@@ -372,7 +372,7 @@ Public Partial Class BacnetUnitPropertyEditor
 
                     m_UnitTreeView.ResetScrollable()
 
-                Case PropertyEditorDisplayMode.Preview
+                Case PropertyEditorDisplayMode.Label
                     m_Label.Text = UnitsManager.GetUnit(CType(CInt(BoundProperty.Value), EngineeringUnits)).ShortName
             End Select
 
@@ -384,14 +384,14 @@ Public Partial Class BacnetUnitPropertyEditor
         If BoundProperty IsNot Nothing Then
             Try
                 Select Case DisplayMode
-                    Case PropertyEditorDisplayMode.Edit, PropertyEditorDisplayMode.Inspection
+                    Case PropertyEditorDisplayMode.Standard, PropertyEditorDisplayMode.Readonly
                         ' An error message is cleared only when no CustomError is set, so a custom
                         ' error stays visible.
                         If String.IsNullOrEmpty(CustomError) Then
                             ClearErrorMessage(m_UltraComboEditor)
                         End If
                         BoundProperty.Value = m_SelectedUnit.Id
-                    Case PropertyEditorDisplayMode.Preview
+                    Case PropertyEditorDisplayMode.Label
                         ' Do nothing here
                 End Select
             Catch e As Exception
@@ -444,7 +444,7 @@ Public Partial Class BacnetUnitPropertyEditor
     ''' This method should return the active control.
     ''' </summary>
     Public Overrides Function GetActiveControl() As System.Windows.Forms.Control
-        If DisplayMode = PropertyEditorDisplayMode.Edit OrElse DisplayMode = PropertyEditorDisplayMode.Inspection Then
+        If DisplayMode = PropertyEditorDisplayMode.Standard OrElse DisplayMode = PropertyEditorDisplayMode.Readonly Then
             Return m_UltraComboEditor
         Else
             Return m_Label

@@ -56,7 +56,7 @@ Inherits Braretix.Network.Win.PropertyEditor
 
       ' The width is applied only when the combo is built, so the control is rebuilt in the modes
       ' that have one.
-      If DisplayMode = PropertyEditorDisplayMode.Editable OrElse DisplayMode = PropertyEditorDisplayMode.ReadOnly Then
+      If DisplayMode = PropertyEditorDisplayMode.Standard OrElse DisplayMode = PropertyEditorDisplayMode.ReadOnly Then
         Call BuildControl()
       End If
     End Set
@@ -219,9 +219,9 @@ Inherits Braretix.Network.Win.PropertyEditor
     m_SensorTreeView = Nothing
 
     Select Case DisplayMode
-      Case PropertyEditorDisplayMode.Editable, PropertyEditorDisplayMode.ReadOnly
+      Case PropertyEditorDisplayMode.Standard, PropertyEditorDisplayMode.ReadOnly
         BuildUltraComboEditor()
-      Case PropertyEditorDisplayMode.TransparentEditor
+      Case PropertyEditorDisplayMode.Label
         BuildLabel()
     End Select
 
@@ -348,7 +348,7 @@ Inherits Braretix.Network.Win.PropertyEditor
       End If
 
       Select Case DisplayMode
-        Case PropertyEditorDisplayMode.Editable, PropertyEditorDisplayMode.ReadOnly
+        Case PropertyEditorDisplayMode.Standard, PropertyEditorDisplayMode.ReadOnly
           m_UltraComboEditor.ReadOnly = BoundProperty.IsReadOnly OrElse DisplayMode = PropertyEditorDisplayMode.ReadOnly
           ' A non-empty CustomError takes precedence, and the built-in message is only set or
           ' cleared when there is none.
@@ -364,7 +364,7 @@ Inherits Braretix.Network.Win.PropertyEditor
 
           m_SensorTreeView.ResetScrollable()
 
-        Case PropertyEditorDisplayMode.TransparentEditor
+        Case PropertyEditorDisplayMode.Label
           Dim value As EnOceanDeviceInfo = EnOceanDeviceProfileManager.GetDeviceInfo(CInt(BoundProperty.Value))
 
           If value IsNot Nothing Then
@@ -382,7 +382,7 @@ Inherits Braretix.Network.Win.PropertyEditor
     If BoundProperty IsNot Nothing Then
       Try
         Select Case DisplayMode
-          Case PropertyEditorDisplayMode.Editable, PropertyEditorDisplayMode.ReadOnly
+          Case PropertyEditorDisplayMode.Standard, PropertyEditorDisplayMode.ReadOnly
             If String.IsNullOrEmpty(CustomError) Then ClearErrorMessage(m_UltraComboEditor)
 
             If m_SelectedSensor IsNot Nothing Then
@@ -390,7 +390,7 @@ Inherits Braretix.Network.Win.PropertyEditor
             Else
               If String.IsNullOrEmpty(CustomError) Then SetErrorMessage(m_UltraComboEditor, "Invalid sensor")
             End If
-          Case PropertyEditorDisplayMode.TransparentEditor
+          Case PropertyEditorDisplayMode.Label
 
         End Select
 
@@ -420,7 +420,7 @@ Inherits Braretix.Network.Win.PropertyEditor
   End Sub
 
   Public Overrides Function GetActiveControl() As System.Windows.Forms.Control
-    If DisplayMode = PropertyEditorDisplayMode.Editable OrElse DisplayMode = PropertyEditorDisplayMode.ReadOnly Then
+    If DisplayMode = PropertyEditorDisplayMode.Standard OrElse DisplayMode = PropertyEditorDisplayMode.ReadOnly Then
       Return m_UltraComboEditor
     Else
       Return m_Label

@@ -202,7 +202,7 @@ Partial Class BinaryValueAlarmConfigurator
         Me.bpeAlarmValue.AutoResizePropertyNameInContainer = True
         Me.bpeAlarmValue.AutoSizePropertyName = False
         Me.bpeAlarmValue.DesignEditingControlsLeftOffset = 109
-        Me.bpeAlarmValue.EditingStyle = Braretix.Network.Win.BooleanEditingStyle.YesNo
+        Me.bpeAlarmValue.EditingStyle = Braretix.Network.Win.BooleanEditingStyle.ComboBox
         Me.bpeAlarmValue.IgnoreOperationalState = False
         Me.bpeAlarmValue.Location = New System.Drawing.Point(3, 3)
         Me.bpeAlarmValue.Margin = New System.Windows.Forms.Padding(3, 3, 3, 0)

@@ -192,7 +192,7 @@ Partial Class DestinationConfiguration
         Me.npeProcessId.RangeVisible = False
         Me.npeProcessId.Size = New System.Drawing.Size(448, 23)
         Me.npeProcessId.TabIndex = 24
-        Me.npeProcessId.UnitsDisplayMode = Braretix.Network.Win.UnitsDisplayMode.HideAll
+        Me.npeProcessId.UnitsDisplayMode = Braretix.Network.Win.UnitsDisplayMode.Hidden
         '
         'Panel1
         '

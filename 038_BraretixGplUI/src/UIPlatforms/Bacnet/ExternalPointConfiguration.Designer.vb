@@ -216,7 +216,7 @@ Me.npeDeviceID.ObjectQuery = "DeviceID"
 Me.npeDeviceID.PropertyName = "Device instance:"
 Me.npeDeviceID.Size = New System.Drawing.Size(322, 25)
 Me.npeDeviceID.TabIndex = 12
-Me.npeDeviceID.UnitsDisplayMode = Braretix.Network.Win.UnitsDisplayMode.[Default]
+Me.npeDeviceID.UnitsDisplayMode = Braretix.Network.Win.UnitsDisplayMode.ShortName
 '
 'Label5
 '
@@ -282,7 +282,7 @@ Me.npeDefaultValue.PropertyName = "Default value:"
 Me.npeDefaultValue.RangeVisible = False
 Me.npeDefaultValue.Size = New System.Drawing.Size(508, 25)
 Me.npeDefaultValue.TabIndex = 34
-Me.npeDefaultValue.UnitsDisplayMode = Braretix.Network.Win.UnitsDisplayMode.[Default]
+Me.npeDefaultValue.UnitsDisplayMode = Braretix.Network.Win.UnitsDisplayMode.ShortName
 '
 'npePollTime
 '

@@ -47,7 +47,7 @@ Public Class ExternalPointConfiguration
         LayoutLogic.SuspendLayout(FlowLayoutPanel1)
         ' Automatic binding has no device or object fields to fill.
         Select Case DirectCast(Me.Resource, BacnetExternalPointResource).BindingType.Value
-            Case ExternalPointBindingType.Database
+            Case ExternalPointBindingType.DatabaseDevice
                 LoadDatabaseFields()
             Case ExternalPointBindingType.Custom
                 LoadCustomFields()
@@ -58,15 +58,15 @@ Public Class ExternalPointConfiguration
         ' The service must suit the mode: Read is only valid for a reader, so a writer holding
         ' Read becomes WriteWithPriority. The Automatic branch below runs only when that
         ' correction was not applied.
-        If ext.NetworkPointMode.Value <> ExternalPointMode.NetworkObjectReader _
-            AndAlso DirectCast(Me.Resource, BacnetExternalPointResource).AccessType.Value = ExternalPointAccessType.Read Then
-            DirectCast(Me.Resource, BacnetExternalPointResource).AccessType.Value = ExternalPointAccessType.WriteWithPriority
+        If ext.NetworkPointMode.Value <> ExternalPointMode.Reader _
+            AndAlso DirectCast(Me.Resource, BacnetExternalPointResource).AccessType.Value = ExternalPointAccessType.ReadProperty Then
+            DirectCast(Me.Resource, BacnetExternalPointResource).AccessType.Value = ExternalPointAccessType.WriteProperty
 
-        ElseIf ext.BindingType.Value = ExternalPointBindingType.Automatic Then
+        ElseIf ext.BindingType.Value = ExternalPointBindingType.Unassigned Then
 
             ' Automatic binding fixes the service: COV for a reader, WriteProperty for a writer.
-            If ext.NetworkPointMode.Value = ExternalPointMode.NetworkObjectReader Then
-                ext.AccessType.Value = ExternalPointAccessType.COV
+            If ext.NetworkPointMode.Value = ExternalPointMode.Reader Then
+                ext.AccessType.Value = ExternalPointAccessType.ConfirmedCOVSubscription
             Else
                 ext.AccessType.Value = ExternalPointAccessType.WriteProperty
             End If
@@ -160,7 +160,7 @@ Public Class ExternalPointConfiguration
 
         ' The object list is only read when the device service state is NotInitialized. In any
         ' other state only the path is shown.
-        If m_SelectedDatabaseDevice Is Nothing = False AndAlso bacService.State = DeviceStatus.NotInitialized Then
+        If m_SelectedDatabaseDevice Is Nothing = False AndAlso bacService.State = DeviceStatus.Initializing Then
             Me.txtDevicePath.Text = m_SelectedDatabaseDevice.Path
 
             ' Init database object selection
@@ -421,14 +421,14 @@ Public Class ExternalPointConfiguration
         ' Reader mode offers only read services. Writer modes offer the rest. WriteOnceOnDefault
         ' and NoService additionally require Database binding.
         Select Case CInt(e.Item.NumericValue)
-            Case ExternalPointAccessType.Read, ExternalPointAccessType.COV, ExternalPointAccessType.ReadPriorityArray, _
+            Case ExternalPointAccessType.ReadProperty, ExternalPointAccessType.ConfirmedCOVSubscription, ExternalPointAccessType.ReadPropertyMultiple, _
               ExternalPointAccessType.ReadWithPriority, ExternalPointAccessType.RecurrentTrigger
-                e.Cancel = ext.NetworkPointMode.Value <> ExternalPointMode.NetworkObjectReader
+                e.Cancel = ext.NetworkPointMode.Value <> ExternalPointMode.Reader
             Case ExternalPointAccessType.WriteOnceOnDefault, ExternalPointAccessType.NoService
-                e.Cancel = ext.NetworkPointMode.Value = ExternalPointMode.NetworkObjectReader OrElse _
-                    DirectCast(Me.Resource, BacnetExternalPointResource).BindingType.Value <> ExternalPointBindingType.Database
+                e.Cancel = ext.NetworkPointMode.Value = ExternalPointMode.Reader OrElse _
+                    DirectCast(Me.Resource, BacnetExternalPointResource).BindingType.Value <> ExternalPointBindingType.DatabaseDevice
             Case Else
-                e.Cancel = ext.NetworkPointMode.Value = ExternalPointMode.NetworkObjectReader
+                e.Cancel = ext.NetworkPointMode.Value = ExternalPointMode.Reader
         End Select
     End Sub
 
@@ -503,10 +503,10 @@ Public Class ExternalPointConfiguration
         Dim dataType As AsnPrimitiveType = ext.GetDataTypeForProperty(ext.PropertyID.Value)
 
         ' Automatic binding hides all parameters and locks the service.
-        Me.grpParameters.ProgrammerVisible = (ext.BindingType.Value <> ExternalPointBindingType.Automatic)
+        Me.grpParameters.ProgrammerVisible = (ext.BindingType.Value <> ExternalPointBindingType.Unassigned)
 
-        Me.epeAccessType.Enabled = (ext.BindingType.Value <> ExternalPointBindingType.Automatic)
-        Me.pnlDatabaseDevice.ProgrammerVisible = (ext.BindingType.Value = ExternalPointBindingType.Database)
+        Me.epeAccessType.Enabled = (ext.BindingType.Value <> ExternalPointBindingType.Unassigned)
+        Me.pnlDatabaseDevice.ProgrammerVisible = (ext.BindingType.Value = ExternalPointBindingType.DatabaseDevice)
 
         Dim bacService As IBacnetService = Nothing
 
@@ -516,7 +516,7 @@ Public Class ExternalPointConfiguration
 
         ' bacService is only set when a device is selected. AndAlso keeps it from being read when
         ' it is Nothing.
-        Me.cboDatabaseObject.Enabled = (m_SelectedDatabaseDevice Is Nothing = False) AndAlso (bacService.State = DeviceStatus.NotInitialized)
+        Me.cboDatabaseObject.Enabled = (m_SelectedDatabaseDevice Is Nothing = False) AndAlso (bacService.State = DeviceStatus.Initializing)
         Me.pnlCustomDevice.ProgrammerVisible = (ext.BindingType.Value = ExternalPointBindingType.Custom)
 
         ' Property and data type stay disabled until the resource yields an object identifier.
@@ -524,27 +524,27 @@ Public Class ExternalPointConfiguration
         Me.bpeUseCurrentDevice.PropertyName = "Current device:"
 
         If ext.IsUsingCOV Then
-            Me.epeProperty.DisplayMode = PropertyEditorDisplayMode.Enumeration
+            Me.epeProperty.DisplayMode = PropertyEditorDisplayMode.Standard
         Else
-            Me.epeProperty.DisplayMode = PropertyEditorDisplayMode.Autocompletion
+            Me.epeProperty.DisplayMode = PropertyEditorDisplayMode.Standard
         End If
 
         Me.epeDataType.Enabled = Me.epeProperty.Enabled
         If dataType = AsnPrimitiveType.Enumerated Then
-            Me.epeDataType.DisplayMode = PropertyEditorDisplayMode.Autocompletion
+            Me.epeDataType.DisplayMode = PropertyEditorDisplayMode.Standard
         ElseIf ext.IsPrimitiveTypeSupported(dataType) Then
-            Me.epeDataType.DisplayMode = PropertyEditorDisplayMode.Enumeration
+            Me.epeDataType.DisplayMode = PropertyEditorDisplayMode.Standard
         Else
             ' The property is not primitive (not supported)
-            Me.epeDataType.DisplayMode = PropertyEditorDisplayMode.Autocompletion
+            Me.epeDataType.DisplayMode = PropertyEditorDisplayMode.Standard
         End If
 
-        Me.npeDefaultValue.ProgrammerVisible = (ext.NetworkPointMode.Value = ExternalPointMode.NetworkObjectReader)
+        Me.npeDefaultValue.ProgrammerVisible = (ext.NetworkPointMode.Value = ExternalPointMode.Reader)
         ' In reader mode, the poll time is hidden only when RecurrentTrigger, Custom binding and
         ' the current device are all selected.
         Me.npePollTime.ProgrammerVisible = (ext.AccessType.Value <> ExternalPointAccessType.RecurrentTrigger) _
          OrElse (ext.BindingType.Value <> ExternalPointBindingType.Custom) OrElse (ext.UseCurrentDevice.Value = False)
-        If ext.NetworkPointMode.Value = ExternalPointMode.NetworkObjectReader Then
+        If ext.NetworkPointMode.Value = ExternalPointMode.Reader Then
             If ext.IsUsingCOV Then
                 Me.npePollTime.PropertyName = "Max receive time:"
             Else
@@ -562,7 +562,7 @@ Public Class ExternalPointConfiguration
 
         End If
         ' The subscription time applies only to a reader using COV and not RecurrentTrigger.
-        Me.npeServiceTime.ProgrammerVisible = (ext.NetworkPointMode.Value = ExternalPointMode.NetworkObjectReader) _
+        Me.npeServiceTime.ProgrammerVisible = (ext.NetworkPointMode.Value = ExternalPointMode.Reader) _
          AndAlso (ext.IsUsingCOV) AndAlso (ext.AccessType.Value <> ExternalPointAccessType.RecurrentTrigger)
 
         Me.btnBrowseDevice.Enabled = Not (ext.AccessType.Value = ExternalPointAccessType.WriteOnceOnDefault) And Not (ext.AccessType.Value = ExternalPointAccessType.NoService)
@@ -577,7 +577,7 @@ Public Class ExternalPointConfiguration
         Dim hasError As Boolean
 
 
-        If extExternalPointResource.BindingType.Value = ExternalPointBindingType.Database Then
+        If extExternalPointResource.BindingType.Value = ExternalPointBindingType.DatabaseDevice Then
             ' Here the device is matched by the instance of its device object, not by
             ' DeviceInstance as when loading.
             Dim selectedDevice As IDevice = extExternalPointResource.DevicePlatform.Device.GetRoot.GetService(Of IDatabaseExplorationService).FindFirstObject(Of IDevice)(Function(dev) dev.GetService(Of IBacnetService).DeviceObject.ObjectIdentifier.InstanceId = extExternalPointResource.DeviceID.Value)
@@ -590,7 +590,7 @@ Public Class ExternalPointConfiguration
             If bacService Is Nothing Then
                 hasError = True
                 Me.errProvider.SetError(Me.btnBrowseDevice, "The configuration refers to an invalid device instance.")
-            ElseIf bacService.State = DeviceStatus.NotInitialized AndAlso bacService.GetObject(New ObjectIdentifier(CUInt(extExternalPointResource.ObjectID.Value))) Is Nothing Then
+            ElseIf bacService.State = DeviceStatus.Initializing AndAlso bacService.GetObject(New ObjectIdentifier(CUInt(extExternalPointResource.ObjectID.Value))) Is Nothing Then
                 hasError = True
                 Me.errProvider.SetError(Me.btnRefreshObjects, "The configuration refers to an invalid BACnet object.")
             End If

@@ -104,7 +104,7 @@ Public Class ExternalPointGenerator
                 ' The IDs are set after CopyTo, so the stepped values are the ones that stay.
                 m_PointsToDuplicate(i).CopyTo(CurrentPoint)
 
-                CurrentPoint.BindingType.Value = ExternalPointBindingType.Bacnet
+                CurrentPoint.BindingType.Value = ExternalPointBindingType.BACnetPointValue
                 CurrentPoint.DeviceID.Value = DeviceIncrementSteps(i)
                 CurrentPoint.ObjectID.Value = ObjectIncrementSteps(i)
                 CurrentPoint.PropertyID.Value = m_PointsToDuplicate(i).PropertyID.Value

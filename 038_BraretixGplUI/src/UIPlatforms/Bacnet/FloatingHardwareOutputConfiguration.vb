@@ -76,7 +76,7 @@ Public Class FloatingHardwareOutputConfiguration
     Private Function CanBeConfiguredAsFloatingOutput(ByVal outputIndex As Integer) As Boolean
         Dim hoComponent As HardwareOutputComponent = CType(CType(Resource, ResourceUsageInfo).DevicePlatform, BacnetPlatform).DeviceTemplate.GetComponent(GetType(HardwareOutputComponent))
         If hoComponent Is Nothing Then Return False
-        If (hoComponent.GetHardwareOutputFeatures(outputIndex) And HardwareOutputFeatures.FloatingOutput) = 0 Then
+        If (hoComponent.GetHardwareOutputFeatures(outputIndex) And HardwareOutputFeatures.Floating) = 0 Then
             Return False
         End If
         Dim floatingOutput As BacnetFloatingOutputResource = CType(Resource, BacnetFloatingOutputResource)

@@ -501,7 +501,7 @@ Partial Class HardwareInputConfiguration
         '
         'bpeFastPulse
         '
-        Me.bpeFastPulse.EditingStyle = Braretix.Network.Win.BooleanEditingStyle.YesOrNo
+        Me.bpeFastPulse.EditingStyle = Braretix.Network.Win.BooleanEditingStyle.ComboBox
         Me.bpeFastPulse.Location = New System.Drawing.Point(6, 25)
         Me.bpeFastPulse.Margin = New System.Windows.Forms.Padding(6, 0, 3, 0)
         Me.bpeFastPulse.Name = "bpeFastPulse"

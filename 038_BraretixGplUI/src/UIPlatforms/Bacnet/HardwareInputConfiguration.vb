@@ -92,17 +92,17 @@ Public Class HardwareInputConfiguration
                     dialog.InputMaxValue = 350000
                     dialog.InputUnits = Braretix.Network.Data.Units.UnitsManager.GetUnit(EngineeringUnits.ohms)
 
-                Case InputSignalType.Milliamps
+                Case InputSignalType.Voltage0To5Volts
                     dialog.InputMinValue = 0
                     dialog.InputMaxValue = 5
                     dialog.InputUnits = Braretix.Network.Data.Units.UnitsManager.GetUnit(EngineeringUnits.volts)
 
-                Case InputSignalType.Voltage
+                Case InputSignalType.Voltage0To10Volts
                     dialog.InputMinValue = 0
                     dialog.InputMaxValue = 10
                     dialog.InputUnits = Braretix.Network.Data.Units.UnitsManager.GetUnit(EngineeringUnits.volts)
 
-                Case InputSignalType.Amps
+                Case InputSignalType.Current0To20Milliamps
                     dialog.InputMinValue = 0
                     dialog.InputMaxValue = 20
                     dialog.InputUnits = Braretix.Network.Data.Units.UnitsManager.GetUnit(EngineeringUnits.milliamperes)
@@ -111,7 +111,7 @@ Public Class HardwareInputConfiguration
 
             ' A MultiState interpretation edits state texts. Every other interpretation edits
             ' numeric outputs.
-            If Me.Resource.SignalInterpretation.Value = InputSignalInterpretation.MultiState Then
+            If Me.Resource.SignalInterpretation.Value = InputSignalInterpretation.MultiLevel Then
                 dialog.LookupTableMode = LookupTableMode.StateTextMode
             Else
                 dialog.LookupTableMode = LookupTableMode.NumericMode
@@ -220,7 +220,7 @@ Public Class HardwareInputConfiguration
         ' Only an analog value object gets the unit on its alarm limits. The control is located by
         ' the name AddAlarmsTab gives it, so the two names must stay equal.
         If Me.tabHwInput.TabPages("tabpAlarms") IsNot Nothing _
-          AndAlso Me.Resource.GetObjectType = BacnetObjectType.BacnetAnalogValue Then
+          AndAlso Me.Resource.GetObjectType = BacnetObjectType.Analog Then
             ' Find the alarm configuration control, if any.
             Dim foundControls As Control() = Me.tabHwInput.TabPages("tabpAlarms").Controls.Find("AlarmConfigurationControl", True)
             ' Only the first control found with that name is checked.
@@ -244,43 +244,43 @@ Public Class HardwareInputConfiguration
 
             Case InputSignalInterpretation.Digital
                 ' Do we add a digital interpretation?
-                If ((m_Features And HardwareInputFeatures.HasDigital) <> HardwareInputFeatures.HasDigital) Then
+                If ((m_Features And HardwareInputFeatures.Digital) <> HardwareInputFeatures.Digital) Then
                     e.Cancel = True
                 End If
 
-            Case InputSignalInterpretation.MultiState
+            Case InputSignalInterpretation.MultiLevel
                 ' Do we add a multi state?
-                If ((m_Features And HardwareInputFeatures.HasMultistate) <> HardwareInputFeatures.HasMultistate) Then
+                If ((m_Features And HardwareInputFeatures.MultiLevel) <> HardwareInputFeatures.MultiLevel) Then
                     e.Cancel = True
                 End If
 
             Case InputSignalInterpretation.Pulse
                 ' Do we add a pulse interpretation?
-                If ((m_Features And HardwareInputFeatures.HasPulse) <> HardwareInputFeatures.HasPulse) Then
+                If ((m_Features And HardwareInputFeatures.Pulse) <> HardwareInputFeatures.Pulse) Then
                     e.Cancel = True
                 End If
 
             Case InputSignalInterpretation.TransTable
                 ' Do we add a transtable interpretation?
-                If ((m_Features And HardwareInputFeatures.HasLookupTable) <> HardwareInputFeatures.HasLookupTable) Then
+                If ((m_Features And HardwareInputFeatures.TransTable) <> HardwareInputFeatures.TransTable) Then
                     e.Cancel = True
                 End If
 
             Case InputSignalInterpretation.SetpointOffset
                 ' Do we add a setpoint offset interpretation?
-                If ((m_Features And HardwareInputFeatures.HasSetpointAdjust) <> HardwareInputFeatures.HasSetpointAdjust) Then
+                If ((m_Features And HardwareInputFeatures.SetpointOffset) <> HardwareInputFeatures.SetpointOffset) Then
                     e.Cancel = True
                 End If
 
             Case InputSignalInterpretation.Thermistor
                 ' Do we add thermistor signal type?
-                If ((m_Features And HardwareInputFeatures.HasThermistor) <> HardwareInputFeatures.HasThermistor) Then
+                If ((m_Features And HardwareInputFeatures.Thermistor) <> HardwareInputFeatures.Thermistor) Then
                     e.Cancel = True
                 End If
 
             Case InputSignalInterpretation.Linear
                 ' Do we add a linear interpretation
-                If ((m_Features And HardwareInputFeatures.HasLinear) <> HardwareInputFeatures.HasLinear) Then
+                If ((m_Features And HardwareInputFeatures.Linear) <> HardwareInputFeatures.Linear) Then
                     e.Cancel = True
                 End If
 
@@ -297,21 +297,21 @@ Public Class HardwareInputConfiguration
             Case InputSignalType.Resistance
                 ' The resistance signal type is always available.
 
-            Case InputSignalType.Milliamps
+            Case InputSignalType.Voltage0To5Volts
                 ' Do we add the milliamps type?
-                If ((m_Features And HardwareInputFeatures.HasSignalTypeMilliamps) <> HardwareInputFeatures.HasSignalTypeMilliamps) Then
+                If ((m_Features And HardwareInputFeatures.Voltage0To5Volts) <> HardwareInputFeatures.Voltage0To5Volts) Then
                     e.Cancel = True
                 End If
 
-            Case InputSignalType.Voltage
+            Case InputSignalType.Voltage0To10Volts
                 ' Do we add the voltage type?
-                If ((m_Features And HardwareInputFeatures.HasSignalTypeVoltage) <> HardwareInputFeatures.HasSignalTypeVoltage) Then
+                If ((m_Features And HardwareInputFeatures.Voltage0To10Volts) <> HardwareInputFeatures.Voltage0To10Volts) Then
                     e.Cancel = True
                 End If
 
-            Case InputSignalType.Amps
+            Case InputSignalType.Current0To20Milliamps
                 ' Do we add the amps type?
-                If ((m_Features And HardwareInputFeatures.HasSignalTypeAmps) <> HardwareInputFeatures.HasSignalTypeAmps) Then
+                If ((m_Features And HardwareInputFeatures.Current0To20Milliamps) <> HardwareInputFeatures.Current0To20Milliamps) Then
                     e.Cancel = True
                 End If
 
@@ -340,7 +340,7 @@ Public Class HardwareInputConfiguration
         Dim SignalInterpretation As InputSignalInterpretation = Me.Resource.SignalInterpretation.Value
 
         ' If the signal interpretation is "disconnected", hide the settings else show them.
-        Me.flpSettings.ProgrammerVisible = (SignalInterpretation <> InputSignalInterpretation.Disabled)
+        Me.flpSettings.ProgrammerVisible = (SignalInterpretation <> InputSignalInterpretation.Disconnected)
 
         ' Every interpretation change disposes the previous enumeration helper. Only Digital and
         ' MultiState create a new one, so for other interpretations the field still refers to the
@@ -358,7 +358,7 @@ Public Class HardwareInputConfiguration
             Case InputSignalInterpretation.TransTable
                 Me.DisplayInterfaceForTransTable()
 
-            Case InputSignalInterpretation.MultiState
+            Case InputSignalInterpretation.MultiLevel
                 Me.DisplayInterfaceForMultiLeVel()
 
             Case InputSignalInterpretation.SetpointOffset
@@ -438,11 +438,11 @@ Public Class HardwareInputConfiguration
         Select Case Me.Resource.SignalType.Value
             Case InputSignalType.Resistance
                 Me.SetRoundingPrecisionOfSignal("#,0")
-            Case InputSignalType.Milliamps
+            Case InputSignalType.Voltage0To5Volts
                 Me.SetRoundingPrecisionOfSignal("#,0.####")
-            Case InputSignalType.Voltage
+            Case InputSignalType.Voltage0To10Volts
                 Me.SetRoundingPrecisionOfSignal("#,0.####")
-            Case InputSignalType.Amps
+            Case InputSignalType.Current0To20Milliamps
                 Me.SetRoundingPrecisionOfSignal("#,0.####")
         End Select
 
@@ -503,7 +503,7 @@ Public Class HardwareInputConfiguration
         ' usual title back.
         Me.gbOutOfRangeManagement.Text = "Configuration"
         ' The supply type choice appears only when the input has the fast pulse feature.
-        Me.bpeFastPulse.ProgrammerVisible = (((m_Features And HardwareInputFeatures.HasFastPulse) = HardwareInputFeatures.HasFastPulse))
+        Me.bpeFastPulse.ProgrammerVisible = (((m_Features And HardwareInputFeatures.FastPulse) = HardwareInputFeatures.FastPulse))
         Me.gbOutputConditionning.ProgrammerVisible = False
 
         ' AddAlarmsTab does nothing while an alarms tab exists, so the old tab is removed first.

@@ -91,7 +91,7 @@ Public Class HardwareOutputConfiguration
 
         ' The unit suffix is applied only when the alarms tab holds an
         ' AnalogValueAlarmConfigurator. A binary configurator has no limit editors.
-        If Me.tabHwOutput.TabPages("tabpAlarms") IsNot Nothing AndAlso CType(Me.Resource, BacnetHardwareOutputResource).GetObjectType = BacnetObjectType.ANALOG_INPUT Then
+        If Me.tabHwOutput.TabPages("tabpAlarms") IsNot Nothing AndAlso CType(Me.Resource, BacnetHardwareOutputResource).GetObjectType = BacnetObjectType.Analog Then
 
             Dim matchedControl As Control() = Me.tabHwOutput.TabPages("tabpAlarms").Controls.Find("AlarmConfigurationControl", True)
 
@@ -110,26 +110,26 @@ Public Class HardwareOutputConfiguration
         ' hardware lacks the matching feature bit. Values not listed here, such as Unassigned, are
         ' always offered.
         Select Case e.Item.NumericValue
-            Case OutputSignalType.Led
+            Case OutputSignalType.Floating
                 e.Cancel = True
-            Case OutputSignalType.Analog0To10V
-                If (m_Features And HardwareOutputFeatures.Analog_0_10v) = 0 Then
+            Case OutputSignalType.Analog0To10Volts
+                If (m_Features And HardwareOutputFeatures.Analog_0_10_V) = 0 Then
                     e.Cancel = True
                 End If
-            Case OutputSignalType.Analog0To20mA
-                If (m_Features And HardwareOutputFeatures.Analog_0_20mA) = 0 Then
+            Case OutputSignalType.Analog0To20Milliamps
+                If (m_Features And HardwareOutputFeatures.Analog_0_20_mA) = 0 Then
                     e.Cancel = True
                 End If
             Case OutputSignalType.Digital
                 If (m_Features And HardwareOutputFeatures.Digital) = 0 Then
                     e.Cancel = True
                 End If
-            Case OutputSignalType.PWM
-                If (m_Features And HardwareOutputFeatures.PWM) = 0 Then
+            Case OutputSignalType.PulseWidthModulation
+                If (m_Features And HardwareOutputFeatures.PulseWidthModulation) = 0 Then
                     e.Cancel = True
                 End If
-            Case OutputSignalType.DigitalInverted
-                If (m_Features And HardwareOutputFeatures.DigitalInverted) = 0 Then
+            Case OutputSignalType.Pulse
+                If (m_Features And HardwareOutputFeatures.Pulse) = 0 Then
                     e.Cancel = True
                 End If
         End Select
@@ -150,13 +150,13 @@ Public Class HardwareOutputConfiguration
         Me.flpSettings.ProgrammerVisible = (signalType <> OutputSignalType.Unassigned)
 
         Select Case signalType
-            Case OutputSignalType.Digital, OutputSignalType.DigitalInverted
+            Case OutputSignalType.Digital, OutputSignalType.Pulse
                 DisplayInterfaceForDigital()
-            Case OutputSignalType.PWM
+            Case OutputSignalType.PulseWidthModulation
                 DisplayInterfaceForPulseWidthModulation()
-            Case OutputSignalType.Analog0To10V
+            Case OutputSignalType.Analog0To10Volts
                 DisplayInterfaceForAnalog0To10Volts()
-            Case OutputSignalType.Analog0To20mA
+            Case OutputSignalType.Analog0To20Milliamps
                 DisplayInterfaceForAnalog0To20Milliamps()
             Case Else
                 DisplayInterfaceForUnassigned()
@@ -180,8 +180,8 @@ Public Class HardwareOutputConfiguration
             Me.peMaximum.PropertyName = "HOA ON threshold:"
 
             ' Both HOA thresholds are measured in volts, from 0 to 12.
-            SetUnitAndRange(Me.peMinimum, 0, 12, UnitsManager.GetUnit(EngineeringUnits.Volt))
-            SetUnitAndRange(Me.peMaximum, 0, 12, UnitsManager.GetUnit(EngineeringUnits.Volt))
+            SetUnitAndRange(Me.peMinimum, 0, 12, UnitsManager.GetUnit(EngineeringUnits.Volts))
+            SetUnitAndRange(Me.peMaximum, 0, 12, UnitsManager.GetUnit(EngineeringUnits.Volts))
         Else
             Me.peMinimum.ProgrammerVisible = False
             Me.peMaximum.ProgrammerVisible = False
@@ -261,8 +261,8 @@ Public Class HardwareOutputConfiguration
         Me.pePwmPeriod.ProgrammerVisible = False
         Me.peReverseAction.ProgrammerVisible = True
 
-        SetUnitAndRange(Me.peMaximum, 0.0, 10.0, UnitsManager.GetUnit(EngineeringUnits.Volt))
-        SetUnitAndRange(Me.peMinimum, 0.0, 10.0, UnitsManager.GetUnit(EngineeringUnits.Volt))
+        SetUnitAndRange(Me.peMaximum, 0.0, 10.0, UnitsManager.GetUnit(EngineeringUnits.Volts))
+        SetUnitAndRange(Me.peMinimum, 0.0, 10.0, UnitsManager.GetUnit(EngineeringUnits.Volts))
 
         SetBacnetPropertiesForDigital(False)
         RemoveAlarmsTab()

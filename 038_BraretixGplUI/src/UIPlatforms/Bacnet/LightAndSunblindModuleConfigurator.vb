@@ -91,11 +91,11 @@ Public Class LightAndSunblindModuleConfigurator
    Private Sub DisplayLightAndSunblindModuleProperty(ByVal prop As LightAndSunblindPropertyInfo)
       ' Property types other than these four get no editor.
       Select Case prop.Type
-         Case LightAndSunblindPropertyType.Number
+         Case LightAndSunblindPropertyType.Numeric
             ResourceConfiguratorManager.CreateNumericPropertyEditor(prop, oflpLightAndSunblindModule, Resource.ResourceManager.Project.MeasurementSystem)
          Case LightAndSunblindPropertyType.Text
             ResourceConfiguratorManager.CreateTextPropertyEditor(prop, oflpLightAndSunblindModule)
-         Case LightAndSunblindPropertyType.Enumeration
+         Case LightAndSunblindPropertyType.[Enum]
             ResourceConfiguratorManager.CreateEnumPropertyEditor(prop, oflpLightAndSunblindModule)
          Case LightAndSunblindPropertyType.Boolean
             ResourceConfiguratorManager.CreateBooleanPropertyEditor(prop, oflpLightAndSunblindModule)

@@ -69,12 +69,12 @@ Public Class LightAndSunblindModuleInputConfigurator
                                                          Resource.ResourceManager.Project.MeasurementSystem)
                     Case LightAndSunblindPropertyType.Boolean
                         CNFC.CreateBooleanPropertyEditor(moduleInputProperty, ctrls(0))
-                    Case LightAndSunblindPropertyType.String
+                    Case LightAndSunblindPropertyType.Text
                         CNFC.CreateTextPropertyEditor(moduleInputProperty, ctrls(0))
-                    Case LightAndSunblindPropertyType.Enumeration
+                    Case LightAndSunblindPropertyType.[Enum]
                         CNFC.CreateEnumPropertyEditor(moduleInputProperty, ctrls(0))
                     ' Configuration properties get no editor.
-                    Case LightAndSunblindPropertyType.Configuration
+                    Case LightAndSunblindPropertyType.StateTextEnum
                 End Select
             Next
 

@@ -70,15 +70,15 @@ Public Class LightOutputConfigurator
 
                     ' Subsystem properties, and any type not listed here, get no editor.
                     Select Case propInfo.Type
-                        Case LightAndSunblindPropertyType.Subsystem
+                        Case LightAndSunblindPropertyType.StateTextEnum
                             'Do nothing for now
-                        Case LightAndSunblindPropertyType.Analog
+                        Case LightAndSunblindPropertyType.Numeric
                             ResourceConfiguratorManager.CreateNumericPropertyEditor(propInfo, foundControls(0), Me.Resource.ResourceManager.Project.MeasurementSystem)
-                        Case LightAndSunblindPropertyType.Enumeration
+                        Case LightAndSunblindPropertyType.[Enum]
                             ResourceConfiguratorManager.CreateEnumPropertyEditor(propInfo, foundControls(0))
-                        Case LightAndSunblindPropertyType.Digital
+                        Case LightAndSunblindPropertyType.[Boolean]
                             ResourceConfiguratorManager.CreateBooleanPropertyEditor(propInfo, foundControls(0))
-                        Case LightAndSunblindPropertyType.Textual
+                        Case LightAndSunblindPropertyType.Text
                             ResourceConfiguratorManager.CreateTextPropertyEditor(propInfo, foundControls(0))
                     End Select
                 End If

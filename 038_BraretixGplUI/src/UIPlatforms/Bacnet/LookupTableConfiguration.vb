@@ -185,7 +185,7 @@ Public Class LookupTableConfiguration
 
 #Region "Panel handling and Creation routine"
     Private Sub InitializeScreen()
-        If Resource.SignalInterpretation.Value = InputSignalInterpretation.MultiStage Then
+        If Resource.SignalInterpretation.Value = InputSignalInterpretation.MultiLevel Then
             Me.Text = "MultiLevel Configuration"
         Else
             Me.Text = "Custom Configuration"
@@ -303,7 +303,7 @@ Public Class LookupTableConfiguration
             For j = 0 To 1
                 If (m_LookupTableMode = LookupTableMode.NumericMode) OrElse (j = 0) Then
                     Dim inputEditor As New NumericPropertyEditor
-                    inputEditor.UnitsDisplayMode = UnitsDisplayMode.Select
+                    inputEditor.UnitsDisplayMode = UnitsDisplayMode.ShortName
                     inputEditor.PropertyNameVisible = False
                     inputEditor.RangeVisible = False
                     inputEditor.Margin = New System.Windows.Forms.Padding(3, 0, 3, 0)

@@ -79,7 +79,7 @@ Partial Class ManualTimeSyncConfiguration
         '
         'bpeTimeZone
         '
-        Me.bpeTimeZone.EditingStyle = Braretix.Network.Win.BooleanEditingStyle.TextListBox
+        Me.bpeTimeZone.EditingStyle = Braretix.Network.Win.BooleanEditingStyle.ComboBox
         Me.bpeTimeZone.Location = New System.Drawing.Point(126, 15)
         Me.bpeTimeZone.Name = "bpeTimeZone"
         Me.bpeTimeZone.ObjectQuery = "UtcTimeSync"

@@ -160,7 +160,7 @@ Namespace UIPlatforms.Bacnet
             '
             'tpeFaultValues
             '
-            Me.tpeFaultValues.DisplayMode = Braretix.Network.Win.PropertyEditorDisplayMode.Horizontal
+            Me.tpeFaultValues.DisplayMode = Braretix.Network.Win.PropertyEditorDisplayMode.Standard
             Me.tpeFaultValues.DesignEditingControlsLeftOffset = 88
             Me.tpeFaultValues.EditingControlWidth = 240
             Me.tpeFaultValues.InheritObject = False
@@ -175,7 +175,7 @@ Namespace UIPlatforms.Bacnet
             '
             'tpeAlarmValues
             '
-            Me.tpeAlarmValues.DisplayMode = Braretix.Network.Win.PropertyEditorDisplayMode.Horizontal
+            Me.tpeAlarmValues.DisplayMode = Braretix.Network.Win.PropertyEditorDisplayMode.Standard
             Me.tpeAlarmValues.DesignEditingControlsLeftOffset = 88
             Me.tpeAlarmValues.EditingControlWidth = 240
             Me.tpeAlarmValues.InheritObject = False

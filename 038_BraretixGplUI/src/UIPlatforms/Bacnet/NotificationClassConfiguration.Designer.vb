@@ -234,7 +234,7 @@ Partial Class NotificationClassConfiguration
         Me.npeOffnormalPriority.PropertyName = "To offnormal priority:"
         Me.npeOffnormalPriority.Size = New System.Drawing.Size(342, 23)
         Me.npeOffnormalPriority.TabIndex = 0
-        Me.npeOffnormalPriority.UnitsDisplayMode = Braretix.Network.Win.UnitsDisplayMode.None
+        Me.npeOffnormalPriority.UnitsDisplayMode = Braretix.Network.Win.UnitsDisplayMode.Hidden
         '
         'pnlEventEnable
         '
@@ -303,7 +303,7 @@ Partial Class NotificationClassConfiguration
         Me.npeNormalPriority.PropertyName = "To normal priority:"
         Me.npeNormalPriority.Size = New System.Drawing.Size(342, 23)
         Me.npeNormalPriority.TabIndex = 1
-        Me.npeNormalPriority.UnitsDisplayMode = Braretix.Network.Win.UnitsDisplayMode.None
+        Me.npeNormalPriority.UnitsDisplayMode = Braretix.Network.Win.UnitsDisplayMode.Hidden
         '
         'npeFaultPriority
         '
@@ -316,7 +316,7 @@ Partial Class NotificationClassConfiguration
         Me.npeFaultPriority.PropertyName = "To fault priority:"
         Me.npeFaultPriority.Size = New System.Drawing.Size(342, 23)
         Me.npeFaultPriority.TabIndex = 2
-        Me.npeFaultPriority.UnitsDisplayMode = Braretix.Network.Win.UnitsDisplayMode.None
+        Me.npeFaultPriority.UnitsDisplayMode = Braretix.Network.Win.UnitsDisplayMode.Hidden
         '
         'GroupBox3
         '

@@ -185,7 +185,7 @@ Partial Class PidLoopConfigurator
       Me.peDeadBand.Size = New System.Drawing.Size(388, 25)
       Me.peDeadBand.TabIndex = 3
       Me.peDeadBand.UnitsChangeable = False
-      Me.peDeadBand.UnitsDisplayMode = Braretix.Network.Win.UnitsDisplayMode.NoUnits
+      Me.peDeadBand.UnitsDisplayMode = Braretix.Network.Win.UnitsDisplayMode.Hidden
       '
       'peDerivativeTime
       '
@@ -229,7 +229,7 @@ Partial Class PidLoopConfigurator
       Me.peProportionalBand.Size = New System.Drawing.Size(389, 25)
       Me.peProportionalBand.TabIndex = 0
       Me.peProportionalBand.UnitsChangeable = False
-      Me.peProportionalBand.UnitsDisplayMode = Braretix.Network.Win.UnitsDisplayMode.NoUnits
+      Me.peProportionalBand.UnitsDisplayMode = Braretix.Network.Win.UnitsDisplayMode.Hidden
       '
       'tabBacnetProps
       '

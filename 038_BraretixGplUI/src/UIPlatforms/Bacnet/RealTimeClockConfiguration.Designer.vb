@@ -130,7 +130,7 @@ Partial Class RealTimeClockConfiguration
         Me.npeDstMinuteStop.PropertyName = "Minute:"
         Me.npeDstMinuteStop.Size = New System.Drawing.Size(232, 25)
         Me.npeDstMinuteStop.TabIndex = 4
-        Me.npeDstMinuteStop.UnitsDisplayMode = Braretix.Network.Win.UnitsDisplayMode.NameOnly
+        Me.npeDstMinuteStop.UnitsDisplayMode = Braretix.Network.Win.UnitsDisplayMode.FullName
         '
         'npeDstHourStop
         '
@@ -146,7 +146,7 @@ Partial Class RealTimeClockConfiguration
         Me.npeDstHourStop.PropertyName = "Hour:"
         Me.npeDstHourStop.Size = New System.Drawing.Size(232, 25)
         Me.npeDstHourStop.TabIndex = 3
-        Me.npeDstHourStop.UnitsDisplayMode = Braretix.Network.Win.UnitsDisplayMode.NameOnly
+        Me.npeDstHourStop.UnitsDisplayMode = Braretix.Network.Win.UnitsDisplayMode.FullName
         '
         'EpeDstMonthStop
         '
@@ -208,7 +208,7 @@ Partial Class RealTimeClockConfiguration
         Me.npeDstMinuteStart.PropertyName = "Minute:"
         Me.npeDstMinuteStart.Size = New System.Drawing.Size(229, 25)
         Me.npeDstMinuteStart.TabIndex = 4
-        Me.npeDstMinuteStart.UnitsDisplayMode = Braretix.Network.Win.UnitsDisplayMode.NameOnly
+        Me.npeDstMinuteStart.UnitsDisplayMode = Braretix.Network.Win.UnitsDisplayMode.FullName
         '
         'npeDstHourStart
         '
@@ -224,7 +224,7 @@ Partial Class RealTimeClockConfiguration
         Me.npeDstHourStart.PropertyName = "Hour:"
         Me.npeDstHourStart.Size = New System.Drawing.Size(229, 25)
         Me.npeDstHourStart.TabIndex = 3
-        Me.npeDstHourStart.UnitsDisplayMode = Braretix.Network.Win.UnitsDisplayMode.NameOnly
+        Me.npeDstHourStart.UnitsDisplayMode = Braretix.Network.Win.UnitsDisplayMode.FullName
         '
         'EpeDstDayStart
         '
@@ -266,7 +266,7 @@ Partial Class RealTimeClockConfiguration
         'chkDstEnabled
         '
         Me.chkDstEnabled.AutoSize = True
-        CheckBoxlListItem1.ControlAction = Braretix.Win.CheckBoxControlAction.EnableControls
+        CheckBoxlListItem1.ControlAction = Braretix.Win.CheckBoxControlAction.EnabledWhenChecked
         CheckBoxlListItem1.ControlItem = Me.grpDstOptions
         Me.chkDstEnabled.ControlList.Add(CheckBoxlListItem1)
         Me.chkDstEnabled.ForeColor = System.Drawing.Color.Black

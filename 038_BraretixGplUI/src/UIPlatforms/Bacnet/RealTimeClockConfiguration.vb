@@ -11,7 +11,7 @@ Public Class RealTimeClockConfiguration
     ''' Holds the selected list index. The time zone editor binds to this rather than to the
     ''' resource, which stores a name and a bias instead of an index.
     ''' </summary>
-    Private WithEvents m_TempIndexProperty As New Model.Configuration.ScalarProperty(Nothing, "Index", Model.Configuration.ScalarPropertyType.SignedInteger)
+    Private WithEvents m_TempIndexProperty As New Model.Configuration.ScalarProperty(Nothing, "Index", Model.Configuration.ScalarPropertyType.SignedInteger32Bits)
 
 #Region "Properties"
     Public Overloads Property Resource() As BacnetRealTimeClockResource

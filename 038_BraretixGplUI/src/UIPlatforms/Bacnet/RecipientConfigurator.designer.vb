@@ -91,7 +91,7 @@ Partial Class RecipientConfigurator
 		Me.npeDeviceInstance.PropertyName = "Device instance:"
 		Me.npeDeviceInstance.Size = New System.Drawing.Size(337, 23)
 		Me.npeDeviceInstance.TabIndex = 0
-		Me.npeDeviceInstance.UnitsDisplayMode = Braretix.Network.Win.UnitsDisplayMode.None
+		Me.npeDeviceInstance.UnitsDisplayMode = Braretix.Network.Win.UnitsDisplayMode.Hidden
 		'
 		'uTabPageAddress
 		'
@@ -146,7 +146,7 @@ Partial Class RecipientConfigurator
 		Me.npeMstpAddress.PropertyName = "Address:"
 		Me.npeMstpAddress.Size = New System.Drawing.Size(372, 23)
 		Me.npeMstpAddress.TabIndex = 0
-		Me.npeMstpAddress.UnitsDisplayMode = Braretix.Network.Win.UnitsDisplayMode.None
+		Me.npeMstpAddress.UnitsDisplayMode = Braretix.Network.Win.UnitsDisplayMode.Hidden
 		'
 		'pnlIpAddress
 		'
@@ -178,7 +178,7 @@ Partial Class RecipientConfigurator
 		Me.tbIpPort.RangeVisible = False
 		Me.tbIpPort.Size = New System.Drawing.Size(56, 23)
 		Me.tbIpPort.TabIndex = 1
-		Me.tbIpPort.UnitsDisplayMode = Braretix.Network.Win.UnitsDisplayMode.None
+		Me.tbIpPort.UnitsDisplayMode = Braretix.Network.Win.UnitsDisplayMode.Hidden
 		'
 		'lblIpPort
 		'
@@ -209,7 +209,7 @@ Partial Class RecipientConfigurator
 		Me.npeNetworkNumber.PropertyName = "Network number:"
 		Me.npeNetworkNumber.Size = New System.Drawing.Size(320, 23)
 		Me.npeNetworkNumber.TabIndex = 0
-		Me.npeNetworkNumber.UnitsDisplayMode = Braretix.Network.Win.UnitsDisplayMode.None
+		Me.npeNetworkNumber.UnitsDisplayMode = Braretix.Network.Win.UnitsDisplayMode.Hidden
 		'
 		'ogbRecipient
 		'

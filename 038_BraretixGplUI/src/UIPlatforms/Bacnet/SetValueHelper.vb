@@ -16,7 +16,7 @@ Namespace UIPlatforms.Bacnet
         ''' </summary>
         Public Shared Function SetValue(application As GplApplication, resource As BacnetResource) As Boolean
             If TypeOf resource Is BacnetObjectResource Then
-                Return SetValues(application, New ObjectResourcesInfo(resource), "Set", OutOfServiceCommand.UseFormValue, CommandPriority.FreeCommand)
+                Return SetValues(application, New ObjectResourcesInfo(resource), "Set", OutOfServiceCommand.UseFormValue, CommandPriority.Available16)
             Else
                 Return False
             End If
@@ -243,7 +243,7 @@ Namespace UIPlatforms.Bacnet
         End Function
 
         Public Shared Function SetValues(application As GplApplication, action As ObjectResourcesInfo) As Boolean
-            Return SetValues(application, action, "Set", OutOfServiceCommand.UseFormValue, CommandPriority.FreeCommand)
+            Return SetValues(application, action, "Set", OutOfServiceCommand.UseFormValue, CommandPriority.Available16)
         End Function
 
         Public Shared Function AutoValues(application As GplApplication, action As ObjectResourcesInfo) As Boolean

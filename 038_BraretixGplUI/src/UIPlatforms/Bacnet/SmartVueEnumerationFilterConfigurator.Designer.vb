@@ -75,7 +75,7 @@ Partial Class SmartVueEnumerationFilterConfigurator
         '
         Me.BooleanPropertyEditor1.AutoSizePropertyName = False
         Me.BooleanPropertyEditor1.DesignEditingControlsLeftOffset = 70
-        Me.BooleanPropertyEditor1.EditingStyle = Braretix.Network.Win.BooleanEditingStyle.Toggle
+        Me.BooleanPropertyEditor1.EditingStyle = Braretix.Network.Win.BooleanEditingStyle.CheckBox
         Me.BooleanPropertyEditor1.Location = New System.Drawing.Point(15, 20)
         Me.BooleanPropertyEditor1.Name = "BooleanPropertyEditor1"
         Me.BooleanPropertyEditor1.ObjectQuery = "IsStaticEnumerationFilter"

@@ -145,7 +145,7 @@ Public Class SmartVueEnumerationFilterConfigurator
             If TypeOf (register) Is SmartVueValidityBitRegister Then
                 ' Wrap register using EnumItem
                 Dim item = New CustomEnumItem(register)
-                item.DisplayMode = CustomEnumDisplayMode.NameAndDescription
+                item.DisplayMode = CustomEnumDisplayMode.CustomName
                 editor.CustomEnumItems.Add(item)
             End If
         Next

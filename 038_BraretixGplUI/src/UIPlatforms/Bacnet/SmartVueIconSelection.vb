@@ -145,7 +145,7 @@ Public Class SmartVueIconSelection
                     itemList.Add(New CustomEnumItem(enumRegister))
                     ' Registers show both value and description, unlike the built-in icons added
                     ' by the caller.
-                    itemList(itemList.Count - 1).DisplayMode = CustomEnumDisplayMode.ValueAndDescription
+                    itemList(itemList.Count - 1).DisplayMode = CustomEnumDisplayMode.CustomName
                 End If
             End If
         Next

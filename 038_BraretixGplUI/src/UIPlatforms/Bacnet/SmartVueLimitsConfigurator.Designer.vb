@@ -62,7 +62,7 @@ Partial Class SmartVueLimitsConfigurator
         '
         'BooleanPropertyEditor1
         '
-        Me.BooleanPropertyEditor1.EditingStyle = Braretix.Network.Win.BooleanEditingStyle.Toolbar
+        Me.BooleanPropertyEditor1.EditingStyle = Braretix.Network.Win.BooleanEditingStyle.ComboBox
         Me.BooleanPropertyEditor1.Location = New System.Drawing.Point(15, 20)
         Me.BooleanPropertyEditor1.Name = "BooleanPropertyEditor1"
         Me.BooleanPropertyEditor1.ObjectQuery = "IsLowLimitTypeStatic"
@@ -85,7 +85,7 @@ Partial Class SmartVueLimitsConfigurator
         Me.npeLowLimitValue.PropertyName = "Value:"
         Me.npeLowLimitValue.Size = New System.Drawing.Size(253, 25)
         Me.npeLowLimitValue.TabIndex = 2
-        Me.npeLowLimitValue.UnitsDisplayMode = Braretix.Network.Win.UnitsDisplayMode.NumericFormatAndToolTip
+        Me.npeLowLimitValue.UnitsDisplayMode = Braretix.Network.Win.UnitsDisplayMode.FullName
         '
         'opnlLowLimitRegister
         '
@@ -152,7 +152,7 @@ Partial Class SmartVueLimitsConfigurator
         '
         'BooleanPropertyEditor2
         '
-        Me.BooleanPropertyEditor2.EditingStyle = Braretix.Network.Win.BooleanEditingStyle.Toolbar
+        Me.BooleanPropertyEditor2.EditingStyle = Braretix.Network.Win.BooleanEditingStyle.ComboBox
         Me.BooleanPropertyEditor2.Location = New System.Drawing.Point(15, 20)
         Me.BooleanPropertyEditor2.Name = "BooleanPropertyEditor2"
         Me.BooleanPropertyEditor2.ObjectQuery = "IsHighLimitTypeStatic"
@@ -174,7 +174,7 @@ Partial Class SmartVueLimitsConfigurator
         Me.npeHighLimitValue.PropertyName = "Value:"
         Me.npeHighLimitValue.Size = New System.Drawing.Size(250, 25)
         Me.npeHighLimitValue.TabIndex = 2
-        Me.npeHighLimitValue.UnitsDisplayMode = Braretix.Network.Win.UnitsDisplayMode.NumericFormatAndToolTip
+        Me.npeHighLimitValue.UnitsDisplayMode = Braretix.Network.Win.UnitsDisplayMode.FullName
         '
         'opnlHighLimitRegister
         '

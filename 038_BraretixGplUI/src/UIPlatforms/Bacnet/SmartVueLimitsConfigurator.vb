@@ -141,7 +141,7 @@ Public Class SmartVueLimitsConfigurator
         For Each register In Me.Scene.SceneManager.GetAllRegisters()
             If Not register.IsDefaultRegister AndAlso register.IsVisibleToUser AndAlso TypeOf register Is SmartVueValueRegister Then
                 Dim item As New CustomEnumItem(register)
-                item.DisplayMode = CustomEnumDisplayMode.Text
+                item.DisplayMode = CustomEnumDisplayMode.CustomName
                 editor.CustomEnumItems.Add(item)
             End If
         Next

@@ -92,7 +92,7 @@ Partial Class SmartVueSceneConfigurator
         Me.tpeSceneRegisters.AutoSizePropertyName = False
         Me.tpeSceneRegisters.BindingSourceIndicatorPosition = Braretix.Network.Win.PropertyEditorBindingSourceIndicatorPosition.Right
         Me.tpeSceneRegisters.DesignEditingControlsLeftOffset = 88
-        Me.tpeSceneRegisters.DisplayMode = Braretix.Network.Win.PropertyEditorDisplayMode.Display
+        Me.tpeSceneRegisters.DisplayMode = Braretix.Network.Win.PropertyEditorDisplayMode.Label
         Me.tpeSceneRegisters.EditionBackColor = System.Drawing.Color.Empty
         Me.tpeSceneRegisters.EditionForeColor = System.Drawing.Color.Empty
         Me.tpeSceneRegisters.InheritObject = False
@@ -308,7 +308,7 @@ Partial Class SmartVueSceneConfigurator
         Me.NumericPropertyEditor14.PropertyName = "Password:"
         Me.NumericPropertyEditor14.Size = New System.Drawing.Size(266, 25)
         Me.NumericPropertyEditor14.TabIndex = 1
-        Me.NumericPropertyEditor14.UnitsDisplayMode = Braretix.Network.Win.UnitsDisplayMode.Native
+        Me.NumericPropertyEditor14.UnitsDisplayMode = Braretix.Network.Win.UnitsDisplayMode.ShortName
         Me.tpePasswordSceneText.AllowEmptyString = True
         Me.tpePasswordSceneText.AutoResizePropertyNameInContainer = True
         Me.tpePasswordSceneText.AutoSizePropertyName = False
@@ -349,7 +349,7 @@ Partial Class SmartVueSceneConfigurator
         Me.NumericPropertyEditor13.PropertyName = "Set value:"
         Me.NumericPropertyEditor13.Size = New System.Drawing.Size(266, 25)
         Me.NumericPropertyEditor13.TabIndex = 72
-        Me.NumericPropertyEditor13.UnitsDisplayMode = Braretix.Network.Win.UnitsDisplayMode.Native
+        Me.NumericPropertyEditor13.UnitsDisplayMode = Braretix.Network.Win.UnitsDisplayMode.ShortName
         Me.epeChangeRegisterValueRegisters.AutoResizePropertyNameInContainer = True
         Me.epeChangeRegisterValueRegisters.AutoSizeEditingControl = False
         Me.epeChangeRegisterValueRegisters.AutoSizePropertyName = False
@@ -610,7 +610,7 @@ Partial Class SmartVueSceneConfigurator
         Me.tpeStringAvailability.AutoSizePropertyName = False
         Me.tpeStringAvailability.BindingSourceIndicatorPosition = Braretix.Network.Win.PropertyEditorBindingSourceIndicatorPosition.Right
         Me.tpeStringAvailability.DesignEditingControlsLeftOffset = 88
-        Me.tpeStringAvailability.DisplayMode = Braretix.Network.Win.PropertyEditorDisplayMode.Edition
+        Me.tpeStringAvailability.DisplayMode = Braretix.Network.Win.PropertyEditorDisplayMode.Standard
         Me.tpeStringAvailability.EditingControlWidth = 148
         Me.tpeStringAvailability.EditionBackColor = System.Drawing.Color.Empty
         Me.tpeStringAvailability.EditionForeColor = System.Drawing.Color.Empty

@@ -216,7 +216,7 @@ Namespace UIPlatforms.Bacnet
             epeEditDateTimeRegisters.AutoSizePropertyName = False
             epeEditDateTimeRegisters.BindingSourceIndicatorPosition = PropertyEditorBindingSourceIndicatorPosition.Left
             epeEditDateTimeRegisters.DesignEditingControlsLeftOffset = 88
-            epeEditDateTimeRegisters.DisplayMode = Braretix.Network.Win.PropertyEditorDisplayMode.Registers
+            epeEditDateTimeRegisters.DisplayMode = Braretix.Network.Win.PropertyEditorDisplayMode.Readonly
             epeEditDateTimeRegisters.EditingControlWidth = 175
             epeEditDateTimeRegisters.EditionBackColor = System.Drawing.Color.Empty
             epeEditDateTimeRegisters.EditionForeColor = System.Drawing.Color.Empty
@@ -757,7 +757,7 @@ Namespace UIPlatforms.Bacnet
             npeValueRegisterWritePriority.PropertyName = "Write priority:"
             npeValueRegisterWritePriority.Size = New System.Drawing.Size(280, 25)
             npeValueRegisterWritePriority.TabIndex = 53
-            npeValueRegisterWritePriority.UnitsDisplayMode = Braretix.Network.Win.UnitsDisplayMode.UnitAbbreviations
+            npeValueRegisterWritePriority.UnitsDisplayMode = Braretix.Network.Win.UnitsDisplayMode.ShortName
             epeValueRegisterBacnetObj.AutoResizePropertyNameInContainer = True
             epeValueRegisterBacnetObj.AutoSizeEditingControl = False
             epeValueRegisterBacnetObj.BindingSourceIndicatorPosition = PropertyEditorBindingSourceIndicatorPosition.Left

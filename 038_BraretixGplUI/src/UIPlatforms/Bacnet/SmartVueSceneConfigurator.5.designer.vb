@@ -70,7 +70,7 @@ Partial Class SmartVueSceneConfigurator
         npeDefault.RangeVisible = False
         npeDefault.Size = New System.Drawing.Size(280, 25)
         npeDefault.TabIndex = 49
-        npeDefault.UnitsDisplayMode = Braretix.Network.Win.UnitsDisplayMode.[Overridden]
+        npeDefault.UnitsDisplayMode = Braretix.Network.Win.UnitsDisplayMode.FullName
         Me.utabEnumerations.Controls.Add(Me.ogbEnumeration)
         Me.utabEnumerations.Location = New System.Drawing.Point(-10000, -10000)
         Me.utabEnumerations.Name = "utabEnumerations"
@@ -99,7 +99,7 @@ Partial Class SmartVueSceneConfigurator
         npeStartBase.PropertyName = "Start value:"
         npeStartBase.Size = New System.Drawing.Size(280, 25)
         npeStartBase.TabIndex = 54
-        npeStartBase.UnitsDisplayMode = Braretix.Network.Win.UnitsDisplayMode.[Overridden]
+        npeStartBase.UnitsDisplayMode = Braretix.Network.Win.UnitsDisplayMode.FullName
         Me.dgvEnumMembers.AllowUserToAddRows = False
         Me.dgvEnumMembers.AllowUserToDeleteRows = False
         Me.dgvEnumMembers.AllowUserToResizeColumns = False
@@ -269,7 +269,7 @@ Partial Class SmartVueSceneConfigurator
         npeEnumRegisterWritePriority.PropertyName = "Write priority:"
         npeEnumRegisterWritePriority.Size = New System.Drawing.Size(280, 25)
         npeEnumRegisterWritePriority.TabIndex = 60
-        npeEnumRegisterWritePriority.UnitsDisplayMode = Braretix.Network.Win.UnitsDisplayMode.[Overridden]
+        npeEnumRegisterWritePriority.UnitsDisplayMode = Braretix.Network.Win.UnitsDisplayMode.FullName
         epeUnitRegisterSelection.AutoResizePropertyNameInContainer = True
         epeUnitRegisterSelection.AutoSizeEditingControl = False
         epeUnitRegisterSelection.BindingSourceIndicatorPosition = Braretix.Network.Win.PropertyEditorBindingSourceIndicatorPosition.Right
@@ -323,7 +323,7 @@ Partial Class SmartVueSceneConfigurator
         npeIconStartBase.PropertyName = "Start value:"
         npeIconStartBase.Size = New System.Drawing.Size(280, 28)
         npeIconStartBase.TabIndex = 64
-        npeIconStartBase.UnitsDisplayMode = Braretix.Network.Win.UnitsDisplayMode.[Overridden]
+        npeIconStartBase.UnitsDisplayMode = Braretix.Network.Win.UnitsDisplayMode.FullName
         Me.dgvIconMembers.AllowUserToAddRows = False
         Me.dgvIconMembers.AllowUserToDeleteRows = False
         Me.dgvIconMembers.AllowUserToResizeColumns = False
@@ -405,7 +405,7 @@ Partial Class SmartVueSceneConfigurator
         npeDelayRegisterWritePriority.PropertyName = "Write priority:"
         npeDelayRegisterWritePriority.Size = New System.Drawing.Size(280, 25)
         npeDelayRegisterWritePriority.TabIndex = 61
-        npeDelayRegisterWritePriority.UnitsDisplayMode = Braretix.Network.Win.UnitsDisplayMode.[Overridden]
+        npeDelayRegisterWritePriority.UnitsDisplayMode = Braretix.Network.Win.UnitsDisplayMode.FullName
         NumericPropertyEditor16.AutoResizePropertyNameInContainer = True
         NumericPropertyEditor16.BindingSourceIndicatorPosition = Braretix.Network.Win.PropertyEditorBindingSourceIndicatorPosition.Right
         NumericPropertyEditor16.EditingControlWidth = 60
@@ -420,11 +420,11 @@ Partial Class SmartVueSceneConfigurator
         NumericPropertyEditor16.RangeVisible = False
         NumericPropertyEditor16.Size = New System.Drawing.Size(280, 25)
         NumericPropertyEditor16.TabIndex = 56
-        NumericPropertyEditor16.UnitsDisplayMode = Braretix.Network.Win.UnitsDisplayMode.[Overridden]
+        NumericPropertyEditor16.UnitsDisplayMode = Braretix.Network.Win.UnitsDisplayMode.FullName
         bpeDisplay.AutoResizePropertyNameInContainer = True
         bpeDisplay.BindingSourceIndicatorPosition = Braretix.Network.Win.PropertyEditorBindingSourceIndicatorPosition.Right
         bpeDisplay.BitMask = CType(0, Long)
-        bpeDisplay.EditingStyle = Braretix.Network.Win.BooleanEditingStyle.DropDownList
+        bpeDisplay.EditingStyle = Braretix.Network.Win.BooleanEditingStyle.ComboBox
         bpeDisplay.EditionBackColor = System.Drawing.Color.Empty
         bpeDisplay.EditionForeColor = System.Drawing.Color.Empty
         bpeDisplay.Location = New System.Drawing.Point(14, 26)
@@ -464,7 +464,7 @@ Partial Class SmartVueSceneConfigurator
         npeValidityRegisterWritePriority.PropertyName = "Write priority:"
         npeValidityRegisterWritePriority.Size = New System.Drawing.Size(280, 25)
         npeValidityRegisterWritePriority.TabIndex = 61
-        npeValidityRegisterWritePriority.UnitsDisplayMode = Braretix.Network.Win.UnitsDisplayMode.[Overridden]
+        npeValidityRegisterWritePriority.UnitsDisplayMode = Braretix.Network.Win.UnitsDisplayMode.FullName
         epeValidityRegisterBacnetObj.AutoResizePropertyNameInContainer = True
         epeValidityRegisterBacnetObj.AutoSizeEditingControl = False
         epeValidityRegisterBacnetObj.BindingSourceIndicatorPosition = Braretix.Network.Win.PropertyEditorBindingSourceIndicatorPosition.Right
@@ -516,7 +516,7 @@ Partial Class SmartVueSceneConfigurator
         npeModuleMacAddress.RangeVisible = False
         npeModuleMacAddress.Size = New System.Drawing.Size(390, 25)
         npeModuleMacAddress.TabIndex = 50
-        npeModuleMacAddress.UnitsDisplayMode = Braretix.Network.Win.UnitsDisplayMode.[Overridden]
+        npeModuleMacAddress.UnitsDisplayMode = Braretix.Network.Win.UnitsDisplayMode.FullName
         Me.utabGeneralOptions.Controls.Add(Me.ogbGeneralOptions)
         Me.utabGeneralOptions.Location = New System.Drawing.Point(-10000, -10000)
         Me.utabGeneralOptions.Name = "utabGeneralOptions"

@@ -369,19 +369,19 @@ Partial Public Class SmartVueSceneConfigurator
         ' as module objects 0 to 2.
         If (currentScene.SceneType = SmartVueSceneType.StText) Then
             Dim scenespace As New CustomEnumItem(m_SceneManager.DefaultRegisters(0))
-            scenespace.DisplayMode = CustomEnumDisplayMode.Hybrid
+            scenespace.DisplayMode = CustomEnumDisplayMode.CustomName
             epeSceneRegisters.CustomEnumItems.Add(scenespace)
 
             ogbSceneParameters.Text = "Display Space Temp Scene"
         ElseIf (currentScene.SceneType = SmartVueSceneType.StRh) Then
             Dim sceneHumidity As New CustomEnumItem(m_SceneManager.DefaultRegisters(1))
-            sceneHumidity.DisplayMode = CustomEnumDisplayMode.Hybrid
+            sceneHumidity.DisplayMode = CustomEnumDisplayMode.CustomName
             epeSceneRegisters.CustomEnumItems.Add(sceneHumidity)
 
             ogbSceneParameters.Text = "Display Relative Humidity Scene"
         ElseIf (currentScene.SceneType = SmartVueSceneType.Co2) Then
             Dim sceneCO2 As New CustomEnumItem(m_SceneManager.DefaultRegisters(2))
-            sceneCO2.DisplayMode = CustomEnumDisplayMode.Hybrid
+            sceneCO2.DisplayMode = CustomEnumDisplayMode.CustomName
             epeSceneRegisters.CustomEnumItems.Add(sceneCO2)
 
             ogbSceneParameters.Text = "Display CO2 Scene"
@@ -394,7 +394,7 @@ Partial Public Class SmartVueSceneConfigurator
         epeSceneRegisters.RefreshValue()
 
         ' Date scenes show their register as read-only.
-        epeSceneRegisters.DisplayMode = CType(IIf(currentScene.SceneType = SmartVueSceneType.StDate, PropertyEditorDisplayMode.[ReadOnly], PropertyEditorDisplayMode.ReadWrite), PropertyEditorDisplayMode)
+        epeSceneRegisters.DisplayMode = CType(IIf(currentScene.SceneType = SmartVueSceneType.StDate, PropertyEditorDisplayMode.[ReadOnly], PropertyEditorDisplayMode.Standard), PropertyEditorDisplayMode)
 
         ' These editors are shared by every scene function, so each visibility is set explicitly;
         ' a normal display shows only the register list and the decimals.

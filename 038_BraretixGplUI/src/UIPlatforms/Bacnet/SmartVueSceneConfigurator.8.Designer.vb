@@ -77,7 +77,7 @@ Namespace UIPlatforms.Bacnet
             '
             Me.BacnetUnitPropertyEditor2.AutoResizePropertyNameInContainer = True
             Me.BacnetUnitPropertyEditor2.BackColor = System.Drawing.Color.Transparent
-            Me.BacnetUnitPropertyEditor2.BindingSourceIndicatorPosition = Braretix.Network.Win.PropertyEditorBindingSourceIndicatorPosition.None
+            Me.BacnetUnitPropertyEditor2.BindingSourceIndicatorPosition = Braretix.Network.Win.PropertyEditorBindingSourceIndicatorPosition.DoNotDisplay
             Me.BacnetUnitPropertyEditor2.EditionBackColor = System.Drawing.Color.Empty
             Me.BacnetUnitPropertyEditor2.EditionForeColor = System.Drawing.Color.Empty
             Me.BacnetUnitPropertyEditor2.Location = New System.Drawing.Point(19, 49)

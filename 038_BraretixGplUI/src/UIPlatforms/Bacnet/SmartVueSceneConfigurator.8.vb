@@ -39,7 +39,7 @@ Namespace UIPlatforms.Bacnet
       If scene.SceneType = SmartVueSceneType.AddressDeviceSelect Then
         'address with default register
         Dim item As New CustomEnumItem(m_SceneManager.DefaultRegisters(SmartVueConstantRegisterType.DeviceAddress))
-        item.DisplayMode = CustomEnumDisplayMode.Value
+        item.DisplayMode = CustomEnumDisplayMode.NumericValue
         epeSceneRegisters.CustomEnumItems.Add(item)
         epeSceneRegisters.RefreshValue()
 
@@ -51,7 +51,7 @@ Namespace UIPlatforms.Bacnet
       ElseIf scene.SceneType = SmartVueSceneType.ZoneCalibrationTemp Then
         'smart vuezonecalibration temperature
         Dim itemSpaceTemp As New CustomEnumItem(m_SceneManager.DefaultRegisters(SmartVueConstantRegisterType.SmartVueZoneCalibrationTemp))
-        itemSpaceTemp.DisplayMode = CustomEnumDisplayMode.Value
+        itemSpaceTemp.DisplayMode = CustomEnumDisplayMode.NumericValue
         epeSceneRegisters.CustomEnumItems.Add(itemSpaceTemp)
         epeSceneRegisters.RefreshValue()
 
@@ -60,7 +60,7 @@ Namespace UIPlatforms.Bacnet
       ElseIf scene.SceneType = SmartVueSceneType.ZoneCalibrationHumidity Then
         'smart vuezonecalibration humidity
         Dim itemHumidity As New CustomEnumItem(m_SceneManager.DefaultRegisters(SmartVueConstantRegisterType.SmartVueZoneCalibrationHumidity))
-        itemHumidity.DisplayMode = CustomEnumDisplayMode.Value
+        itemHumidity.DisplayMode = CustomEnumDisplayMode.NumericValue
         epeSceneRegisters.CustomEnumItems.Add(itemHumidity)
         epeSceneRegisters.RefreshValue()
 
@@ -69,7 +69,7 @@ Namespace UIPlatforms.Bacnet
       ElseIf scene.SceneType = SmartVueSceneType.ZoneCalibrationCo2 Then
         'smart vuezonecalibration co2
         Dim itemCO2 As New CustomEnumItem(m_SceneManager.DefaultRegisters(SmartVueConstantRegisterType.SmartVueZoneCalibrationCo2))
-        itemCO2.DisplayMode = CustomEnumDisplayMode.Value
+        itemCO2.DisplayMode = CustomEnumDisplayMode.NumericValue
         epeSceneRegisters.CustomEnumItems.Add(itemCO2)
         epeSceneRegisters.RefreshValue()
 
@@ -80,9 +80,9 @@ Namespace UIPlatforms.Bacnet
       'PLX-2516 In case of textboxnumerical (numerical without progress bar), selector registers are not authorized.
       'For reading-only scene, selector registers are displayed to keep the UI intituve.
       epeSceneRegisters.DisplayMode =
-        IIf(scene.SceneType = SmartVueSceneType.ReadOnly, PropertyEditorDisplayMode.Registers, PropertyEditorDisplayMode.RegistersAndSelectors)
+        IIf(scene.SceneType = SmartVueSceneType.ReadOnly, PropertyEditorDisplayMode.Readonly, PropertyEditorDisplayMode.Standard)
       epeEditedSceneRegisters.DisplayMode =
-        IIf(scene.SceneType = SmartVueSceneType.ReadOnly, PropertyEditorDisplayMode.Registers, PropertyEditorDisplayMode.RegistersAndSelectors)
+        IIf(scene.SceneType = SmartVueSceneType.ReadOnly, PropertyEditorDisplayMode.Readonly, PropertyEditorDisplayMode.Standard)
       ' The edited-registers editor appears only for Display scenes, which are the "Display and
       ' Edit" kind.
       epeEditedSceneRegisters.ProgrammerVisible = (scene.SceneFunction.Value = SmartVueSceneFunction.Display)
@@ -226,7 +226,7 @@ Namespace UIPlatforms.Bacnet
       If scene.SceneType = SmartVueSceneType.BaudRate Then
         'baud rate
         Dim itemBaudrate As New CustomEnumItem(m_SceneManager.DefaultRegisters(SmartVueConstantRegisterType.BaudRate))
-        itemBaudrate.DisplayMode = CustomEnumDisplayMode.Value
+        itemBaudrate.DisplayMode = CustomEnumDisplayMode.NumericValue
         epeSelectValueRegisters.CustomEnumItems.Add(itemBaudrate)
 
         ogbSceneParameters.Text = "Edit Baud Rate Scene"
@@ -236,13 +236,13 @@ Namespace UIPlatforms.Bacnet
         ' Wireless commissioning takes its items from ConstantRegisters, whereas baud rate takes
         ' DefaultRegisters.
         Dim itemNetworkSync As New CustomEnumItem(m_SceneManager.ConstantRegisters(SmartVueConstantRegisterType.WirelessCommissioningExited))
-        itemNetworkSync.DisplayMode = CustomEnumDisplayMode.Value
+        itemNetworkSync.DisplayMode = CustomEnumDisplayMode.NumericValue
         epeSelectValueRegisters.CustomEnumItems.Add(itemNetworkSync)        'change selection list index
         epeSelectValueRegisters.RefreshValue()
 
         'Network Synchronization - Wireless request network sync
         Dim itemAddConfirmationText As New CustomEnumItem(m_SceneManager.ConstantRegisters(SmartVueConstantRegisterType.WirelessCommissionedNewDeviceText))
-        itemAddConfirmationText.DisplayMode = CustomEnumDisplayMode.Value
+        itemAddConfirmationText.DisplayMode = CustomEnumDisplayMode.NumericValue
         epeValueEnumTextSection.CustomEnumItems.Add(itemAddConfirmationText)        '(Beacon sent will now add %s to your site)
         epeValueEnumTextSection.RefreshValue()
 
@@ -252,14 +252,14 @@ Namespace UIPlatforms.Bacnet
       End If
 
       opnlStringValueFilter.ProgrammerVisible = Not hideAdvancedSceneType  'hide string value filter
-      epeSelectValueRegisters.DisplayMode = IIf(hideAdvancedSceneType, PropertyEditorDisplayMode.RegistersAndSelectors, PropertyEditorDisplayMode.Registers)
+      epeSelectValueRegisters.DisplayMode = IIf(hideAdvancedSceneType, PropertyEditorDisplayMode.Standard, PropertyEditorDisplayMode.Readonly)
       bpeBlinkTextSelectValueEnum.Visible = Not scene.SceneType = SmartVueSceneType.WirelessCommissioning   'hide blink scene checkbox
       lblBlinkTextSelectValueEnum.Visible = Not scene.SceneType = SmartVueSceneType.WirelessCommissioning
       bpeEditRealTimeSelectValueEnum.Visible = Not scene.SceneType = SmartVueSceneType.WirelessCommissioning  'hide editable value checkbox
       lblEditRealTimeSelectValueEnum.Visible = Not scene.SceneType = SmartVueSceneType.WirelessCommissioning
       ' Selectors are shown in the text section only for wireless commissioning, which is where
       ' the confirmation text item was added.
-      epeValueEnumTextSection.DisplayMode = IIf(scene.SceneType = SmartVueSceneType.WirelessCommissioning, PropertyEditorDisplayMode.RegistersAndSelectors, PropertyEditorDisplayMode.Registers)
+      epeValueEnumTextSection.DisplayMode = IIf(scene.SceneType = SmartVueSceneType.WirelessCommissioning, PropertyEditorDisplayMode.Standard, PropertyEditorDisplayMode.Readonly)
     End Sub
 
 #End Region
@@ -275,7 +275,7 @@ Namespace UIPlatforms.Bacnet
 
       'Network Sync need to be added for it to works, add it in invisible state
       Dim itemNetwork As New CustomEnumItem(m_SceneManager.DefaultRegisters(SmartVueConstantRegisterType.NetworkSync))
-      itemNetwork.DisplayMode = CustomEnumDisplayMode.Value
+      itemNetwork.DisplayMode = CustomEnumDisplayMode.NumericValue
       epeEditDateTimeRegisters.CustomEnumItems.Add(itemNetwork)
       epeEditDateTimeRegisters.RefreshValue()
 
@@ -415,7 +415,7 @@ Namespace UIPlatforms.Bacnet
 
         For Each enumeration In m_SceneManager.Enumerations
           Dim item As New CustomEnumItem(enumeration)
-          item.DisplayMode = CustomEnumDisplayMode.Value
+          item.DisplayMode = CustomEnumDisplayMode.NumericValue
           epeEnum.CustomEnumItems.Add(item)
         Next
 

@@ -310,7 +310,7 @@ Namespace UIPlatforms.Bacnet
             ' Unlike the condition list view, this includes the default condition.
             For Each condition As SmartVueCondition In m_SceneManager.Conditions
                 Dim customEnumItem As New CustomEnumItem(condition)
-                customEnumItem.DisplayMode = CustomEnumDisplayMode.ValueAndName
+                customEnumItem.DisplayMode = CustomEnumDisplayMode.CustomName
                 editor.CustomEnumItems.Add(customEnumItem)
             Next
 
@@ -328,7 +328,7 @@ Namespace UIPlatforms.Bacnet
                         ' Make sure the right type of enum register is added (icon enum vs non-icon enum)
                         If registerType IsNot GetType(SmartVueEnumRegister) OrElse CType(register, SmartVueEnumRegister).IsIconRegister = includeIconEnumRegisters Then
                             Dim customEnumItem As New CustomEnumItem(register)
-                            customEnumItem.DisplayMode = CustomEnumDisplayMode.ValueAndName
+                            customEnumItem.DisplayMode = CustomEnumDisplayMode.CustomName
                             editor.CustomEnumItems.Add(customEnumItem)
                         End If
                     End If
@@ -350,7 +350,7 @@ Namespace UIPlatforms.Bacnet
                 ' This is added even when no delay register exists, so the list always has at
                 ' least this item and 'Text'.
                 Dim defaultCustomEnumItem As New CustomEnumItem(m_SceneManager.DefaultRegisters(9))
-                defaultCustomEnumItem.DisplayMode = CustomEnumDisplayMode.ValueAndName
+                defaultCustomEnumItem.DisplayMode = CustomEnumDisplayMode.CustomName
                 editor.CustomEnumItems.Add(defaultCustomEnumItem)
 
                 ' The SelectedNodes count is checked first, so reading SelectedNodes(0) with
@@ -407,7 +407,7 @@ Namespace UIPlatforms.Bacnet
                 CType(Resource, ResourceUsageInfo).ResourceManager.GetResources(GetType(BacnetHardwareOutputResource), True)
 
                 ' Outputs with a PWM signal type are never offered for binding.
-                If outputResource.SignalType.Value <> OutputSignalType.Pwm Then
+                If outputResource.SignalType.Value <> OutputSignalType.PulseWidthModulation Then
                     bacnetObjects.Add(outputResource)
                 End If
             Next

@@ -429,7 +429,7 @@ Partial Class SmartVueSceneConfigurator
         'bpeAllowNull
         '
         bpeAllowNull.AutoResizePropertyNameInContainer = True
-        bpeAllowNull.BindingSourceIndicatorPosition = Braretix.Network.Win.PropertyEditorBindingSourceIndicatorPosition.BelowPropertyInContainer
+        bpeAllowNull.BindingSourceIndicatorPosition = Braretix.Network.Win.PropertyEditorBindingSourceIndicatorPosition.OutsideInComponent
         bpeAllowNull.BitMask = 0
         bpeAllowNull.EditionBackColor = System.Drawing.Color.Empty
         bpeAllowNull.EditionForeColor = System.Drawing.Color.Empty
@@ -445,7 +445,7 @@ Partial Class SmartVueSceneConfigurator
         epeTextSection.AutoResizePropertyNameInContainer = True
         epeTextSection.AutoSizeEditingControl = False
         epeTextSection.AutoSizePropertyName = False
-        epeTextSection.BindingSourceIndicatorPosition = Braretix.Network.Win.PropertyEditorBindingSourceIndicatorPosition.BelowPropertyInContainer
+        epeTextSection.BindingSourceIndicatorPosition = Braretix.Network.Win.PropertyEditorBindingSourceIndicatorPosition.OutsideInComponent
         epeTextSection.DesignEditingControlsLeftOffset = 88
         epeTextSection.EditingControlWidth = 175
         epeTextSection.EditionBackColor = System.Drawing.Color.Empty
@@ -469,7 +469,7 @@ Partial Class SmartVueSceneConfigurator
         'bpeEditRealTime
         '
         bpeEditRealTime.AutoResizePropertyNameInContainer = True
-        bpeEditRealTime.BindingSourceIndicatorPosition = Braretix.Network.Win.PropertyEditorBindingSourceIndicatorPosition.BelowPropertyInContainer
+        bpeEditRealTime.BindingSourceIndicatorPosition = Braretix.Network.Win.PropertyEditorBindingSourceIndicatorPosition.OutsideInComponent
         bpeEditRealTime.BitMask = 0
         bpeEditRealTime.EditionBackColor = System.Drawing.Color.Empty
         bpeEditRealTime.EditionForeColor = System.Drawing.Color.Empty
@@ -498,7 +498,7 @@ Partial Class SmartVueSceneConfigurator
         epeEditedSceneRegisters.AutoResizePropertyNameInContainer = True
         epeEditedSceneRegisters.AutoSizeEditingControl = False
         epeEditedSceneRegisters.AutoSizePropertyName = False
-        epeEditedSceneRegisters.BindingSourceIndicatorPosition = Braretix.Network.Win.PropertyEditorBindingSourceIndicatorPosition.BelowPropertyInContainer
+        epeEditedSceneRegisters.BindingSourceIndicatorPosition = Braretix.Network.Win.PropertyEditorBindingSourceIndicatorPosition.OutsideInComponent
         epeEditedSceneRegisters.DesignEditingControlsLeftOffset = 88
         epeEditedSceneRegisters.EditingControlWidth = 175
         epeEditedSceneRegisters.EditionBackColor = System.Drawing.Color.Empty
@@ -534,9 +534,9 @@ Partial Class SmartVueSceneConfigurator
         '
         tpeSceneLimit.AutoResizePropertyNameInContainer = True
         tpeSceneLimit.AutoSizePropertyName = False
-        tpeSceneLimit.BindingSourceIndicatorPosition = Braretix.Network.Win.PropertyEditorBindingSourceIndicatorPosition.BelowPropertyInContainer
+        tpeSceneLimit.BindingSourceIndicatorPosition = Braretix.Network.Win.PropertyEditorBindingSourceIndicatorPosition.OutsideInComponent
         tpeSceneLimit.DesignEditingControlsLeftOffset = 88
-        tpeSceneLimit.DisplayMode = Braretix.Network.Win.PropertyEditorDisplayMode.DisplayOnly
+        tpeSceneLimit.DisplayMode = Braretix.Network.Win.PropertyEditorDisplayMode.Label
         tpeSceneLimit.EditingControlWidth = 148
         tpeSceneLimit.EditionBackColor = System.Drawing.Color.Empty
         tpeSceneLimit.EditionForeColor = System.Drawing.Color.Empty
@@ -554,7 +554,7 @@ Partial Class SmartVueSceneConfigurator
         epeDecimals.AutoResizePropertyNameInContainer = True
         epeDecimals.AutoSizeEditingControl = False
         epeDecimals.AutoSizePropertyName = False
-        epeDecimals.BindingSourceIndicatorPosition = Braretix.Network.Win.PropertyEditorBindingSourceIndicatorPosition.BelowPropertyInContainer
+        epeDecimals.BindingSourceIndicatorPosition = Braretix.Network.Win.PropertyEditorBindingSourceIndicatorPosition.OutsideInComponent
         CustomEnumItem1.AssociatedImage = Nothing
         CustomEnumItem1.CustomName = "Auto"
         CustomEnumItem1.MemberName = "Auto"
@@ -602,7 +602,7 @@ Partial Class SmartVueSceneConfigurator
         epeIncrement.AutoResizePropertyNameInContainer = True
         epeIncrement.AutoSizeEditingControl = False
         epeIncrement.AutoSizePropertyName = False
-        epeIncrement.BindingSourceIndicatorPosition = Braretix.Network.Win.PropertyEditorBindingSourceIndicatorPosition.BelowPropertyInContainer
+        epeIncrement.BindingSourceIndicatorPosition = Braretix.Network.Win.PropertyEditorBindingSourceIndicatorPosition.OutsideInComponent
         epeIncrement.DesignEditingControlsLeftOffset = 88
         epeIncrement.EditingControlWidth = 85
         epeIncrement.EditionBackColor = System.Drawing.Color.Empty
@@ -619,7 +619,7 @@ Partial Class SmartVueSceneConfigurator
         '
         EnumPropertyEditor4.AutoResizePropertyNameInContainer = True
         EnumPropertyEditor4.AutoSizePropertyName = False
-        EnumPropertyEditor4.BindingSourceIndicatorPosition = Braretix.Network.Win.PropertyEditorBindingSourceIndicatorPosition.BelowPropertyInContainer
+        EnumPropertyEditor4.BindingSourceIndicatorPosition = Braretix.Network.Win.PropertyEditorBindingSourceIndicatorPosition.OutsideInComponent
         CustomEnumItem7.AssociatedImage = Nothing
         CustomEnumItem7.CustomName = "No Timeout"
         CustomEnumItem7.MemberName = "No Timeout"
@@ -779,7 +779,7 @@ Partial Class SmartVueSceneConfigurator
         'bpeReverse
         '
         bpeReverse.AutoResizePropertyNameInContainer = True
-        bpeReverse.BindingSourceIndicatorPosition = Braretix.Network.Win.PropertyEditorBindingSourceIndicatorPosition.BelowPropertyInContainer
+        bpeReverse.BindingSourceIndicatorPosition = Braretix.Network.Win.PropertyEditorBindingSourceIndicatorPosition.OutsideInComponent
         bpeReverse.BitMask = 0
         bpeReverse.EditionBackColor = System.Drawing.Color.Empty
         bpeReverse.EditionForeColor = System.Drawing.Color.Empty
@@ -795,7 +795,7 @@ Partial Class SmartVueSceneConfigurator
         tpeSceneText.AllowEmptyString = True
         tpeSceneText.AutoResizePropertyNameInContainer = True
         tpeSceneText.AutoSizePropertyName = False
-        tpeSceneText.BindingSourceIndicatorPosition = Braretix.Network.Win.PropertyEditorBindingSourceIndicatorPosition.BelowPropertyInContainer
+        tpeSceneText.BindingSourceIndicatorPosition = Braretix.Network.Win.PropertyEditorBindingSourceIndicatorPosition.OutsideInComponent
         tpeSceneText.CharacterCasing = System.Windows.Forms.CharacterCasing.Upper
         tpeSceneText.DesignEditingControlsLeftOffset = 88
         tpeSceneText.EditingControlWidth = 175
@@ -830,7 +830,7 @@ Partial Class SmartVueSceneConfigurator
         'bpeBlinkValue
         '
         bpeBlinkValue.AutoResizePropertyNameInContainer = True
-        bpeBlinkValue.BindingSourceIndicatorPosition = Braretix.Network.Win.PropertyEditorBindingSourceIndicatorPosition.BelowPropertyInContainer
+        bpeBlinkValue.BindingSourceIndicatorPosition = Braretix.Network.Win.PropertyEditorBindingSourceIndicatorPosition.OutsideInComponent
         bpeBlinkValue.BitMask = 0
         bpeBlinkValue.EditionBackColor = System.Drawing.Color.Empty
         bpeBlinkValue.EditionForeColor = System.Drawing.Color.Empty
@@ -844,7 +844,7 @@ Partial Class SmartVueSceneConfigurator
         'bpeBlinkText
         '
         bpeBlinkText.AutoResizePropertyNameInContainer = True
-        bpeBlinkText.BindingSourceIndicatorPosition = Braretix.Network.Win.PropertyEditorBindingSourceIndicatorPosition.BelowPropertyInContainer
+        bpeBlinkText.BindingSourceIndicatorPosition = Braretix.Network.Win.PropertyEditorBindingSourceIndicatorPosition.OutsideInComponent
         bpeBlinkText.BitMask = 0
         bpeBlinkText.EditionBackColor = System.Drawing.Color.Empty
         bpeBlinkText.EditionForeColor = System.Drawing.Color.Empty

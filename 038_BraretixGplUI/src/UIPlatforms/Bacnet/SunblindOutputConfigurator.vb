@@ -66,16 +66,16 @@ Public Class SunblindOutputConfigurator
                         Case Model.Configuration.Common.LightAndSunblindPropertyType.Boolean
                             Common.ResourceConfiguratorManager.CreateBooleanPropertyEditor(lightAndSunblindPropertyInfo, parents(0))
 
-                        Case Model.Configuration.Common.LightAndSunblindPropertyType.Enumeration
+                        Case Model.Configuration.Common.LightAndSunblindPropertyType.[Enum]
                             Common.ResourceConfiguratorManager.CreateEnumPropertyEditor(lightAndSunblindPropertyInfo, parents(0))
 
-                        Case Model.Configuration.Common.LightAndSunblindPropertyType.String
+                        Case Model.Configuration.Common.LightAndSunblindPropertyType.Text
                             Common.ResourceConfiguratorManager.CreateTextPropertyEditor(lightAndSunblindPropertyInfo, parents(0))
 
                         Case Model.Configuration.Common.LightAndSunblindPropertyType.Numeric
                             Common.ResourceConfiguratorManager.CreateNumericPropertyEditor(lightAndSunblindPropertyInfo, parents(0), Resource.ResourceManager.Project.MeasurementSystem)
 
-                        Case Model.Configuration.Common.LightAndSunblindPropertyType.Unknown
+                        Case Model.Configuration.Common.LightAndSunblindPropertyType.StateTextEnum
                             'Should never happen : Do nothing!
                     End Select
                 End If

@@ -70,9 +70,9 @@ Public Class WirelessInputAlarmsConfiguration
 
         Dim valueAlarmConfigurator As Control
         Select Case objectType
-            Case BacnetObjectType.BinaryInputValue
+            Case BacnetObjectType.Binary
                 valueAlarmConfigurator = New BinaryValueAlarmConfigurator
-            Case BacnetObjectType.MultiStateInputValue
+            Case BacnetObjectType.MultiState
                 valueAlarmConfigurator = New MultiStateValueAlarmConfigurator
             Case Else
                 ' Every object type other than binary and multi-state gets the analog

@@ -307,15 +307,15 @@ Public Class WirelessModuleConfiguration
     Private Sub DisplaySensorInformationProperty(ByVal prop As EnOceanDeviceInputPropertyInfo)
 
         Select Case prop.Type
-            Case EnOceanDeviceInputPropertyType.Numerical
+            Case EnOceanDeviceInputPropertyType.Numeric
                 Me.CreateNumericPropertyEditor(prop, Me.gbSensorInformation)
             Case EnOceanDeviceInputPropertyType.Text
                 Me.CreateTextPropertyEditor(prop, Me.gbSensorInformation)
-            Case EnOceanDeviceInputPropertyType.Enumeration
+            Case EnOceanDeviceInputPropertyType.[Enum]
                 Me.CreateEnumPropertyEditor(prop, Me.gbSensorInformation)
             Case EnOceanDeviceInputPropertyType.Boolean
                 Me.CreateBooleanPropertyEditor(prop, Me.gbSensorInformation)
-            Case EnOceanDeviceInputPropertyType.StateText
+            Case EnOceanDeviceInputPropertyType.StateTextEnum
                 ' Nothing is passed as the input, so sensor-level state text gets no default
                 ' editor and no helper.
                 Me.CreateStateTextPropertyEditor(prop, Me.gbSensorInformation, Nothing)
@@ -345,7 +345,7 @@ Public Class WirelessModuleConfiguration
 
         ' Non-rocker binary inputs get a fixed true/false text editor with a default state. Rocker
         ' switches get none here.
-        If inputResource.GetObjectType = BacnetObjectType.BinaryValue AndAlso Not EnOcean.IsRockerSwitch(CInt(profile)) Then
+        If inputResource.GetObjectType = BacnetObjectType.Binary AndAlso Not EnOcean.IsRockerSwitch(CInt(profile)) Then
 
             Dim ipeRelOff As New EnumPropertyEditor
             ipeRelOff.ObjectQuery = "EnumID"
@@ -396,13 +396,13 @@ Public Class WirelessModuleConfiguration
             If inputProp.IsVisibleToUser Then
 
                 Select Case inputProp.Type
-                    Case EnOceanDeviceInputPropertyType.Numerical
+                    Case EnOceanDeviceInputPropertyType.Numeric
                         'numeric
                         Me.CreateNumericPropertyEditor(inputProp, configGroupBox)
                     Case EnOceanDeviceInputPropertyType.Text
                         'text
                         Me.CreateTextPropertyEditor(inputProp, configGroupBox)
-                    Case EnOceanDeviceInputPropertyType.Enumeration
+                    Case EnOceanDeviceInputPropertyType.[Enum]
                         'enum
                         Me.CreateEnumPropertyEditor(inputProp, configGroupBox)
                         If EnOcean.IsRockerSwitch(CInt(profile)) Then
@@ -431,7 +431,7 @@ Public Class WirelessModuleConfiguration
                     Case EnOceanDeviceInputPropertyType.Boolean
                         'bool
                         Me.CreateBooleanPropertyEditor(inputProp, configGroupBox)
-                    Case EnOceanDeviceInputPropertyType.StateText
+                    Case EnOceanDeviceInputPropertyType.StateTextEnum
                         'state text
                         Me.CreateStateTextPropertyEditor(inputProp, configGroupBox, inputResource)
                         ' This sets the initial enabled state. Later changes come from the Bits(2)
@@ -486,7 +486,7 @@ Public Class WirelessModuleConfiguration
 
 
         ' Units and COV increment apply to analog values only.
-        If inputResource.GetObjectType = BacnetObjectType.AnalogValue Then
+        If inputResource.GetObjectType = BacnetObjectType.Analog Then
 
             Dim upeOUnit As New BacnetUnitPropertyEditor
             upeOUnit.Name = inputResource.CustomInputName.Value & "ObjectUnit"
@@ -520,7 +520,7 @@ Public Class WirelessModuleConfiguration
         npeUpdateInterval.UnitsChangeable = False
         layoutPanel1.Controls.Add(npeUpdateInterval)
 
-        If inputResource.GetObjectType = BacnetObjectType.AnalogValue Then
+        If inputResource.GetObjectType = BacnetObjectType.Analog Then
 
             Dim npeIncrement As New NumericPropertyEditor
             npeIncrement.Size = New System.Drawing.Size(Me.ScalingHelper.ScaleWidth(430), Me.PropertyEditorHeight)
@@ -704,7 +704,7 @@ Public Class WirelessModuleConfiguration
         ' Only UnitId 95 lets the user change units in the editing control. Every other unit is
         ' fixed.
         If prop.UnitId = 95 Then
-            nprdrPropertyEditor.UnitsDisplayMode = UnitsDisplayMode.EditingControl
+            nprdrPropertyEditor.UnitsDisplayMode = UnitsDisplayMode.ShortName
         Else
             nprdrPropertyEditor.UnitsChangeable = False
         End If
@@ -767,7 +767,7 @@ Public Class WirelessModuleConfiguration
     Private Sub CreateBooleanPropertyEditor(ByVal prop As EnOceanDeviceInputPropertyInfo, ByVal parentContainer As Control)
 
         Dim epPropertyEditor As New BooleanPropertyEditor
-        epPropertyEditor.EditingStyle = BooleanEditingStyle.Combo
+        epPropertyEditor.EditingStyle = BooleanEditingStyle.ComboBox
         epPropertyEditor.Size = New System.Drawing.Size(Me.ScalingHelper.ScaleWidth(430), Me.PropertyEditorHeight)
         If parentContainer.Controls.Count = 0 Then
             epPropertyEditor.Location = New System.Drawing.Point(Me.PropertyEditorXPosition, 16)
@@ -887,7 +887,7 @@ Public Class WirelessModuleConfiguration
         ' group, as set by the project's measurement system.
         Dim projectUnits As Braretix.Network.Data.MeasurementSystem = Me.Resource.ResourceManager.Project.MeasurementSystem
 
-        If projectUnits = Braretix.Network.Data.MeasurementSystem.SI Then
+        If projectUnits = Braretix.Network.Data.MeasurementSystem.Metric Then
             toUnit = Braretix.Network.Data.Units.UnitsManager.GetUnit(System.Enum.Parse(GetType(Braretix.Network.Data.Units.EngineeringUnits), propertyInfo.UnitId)).Group.BaseSiUnit
         Else
             toUnit = Braretix.Network.Data.Units.UnitsManager.GetUnit(System.Enum.Parse(GetType(Braretix.Network.Data.Units.EngineeringUnits), propertyInfo.UnitId)).Group.BaseUsUnit

@@ -177,14 +177,14 @@ Partial Class HardwareInputConfiguration
         Me.bfeInputType.BackColor = System.Drawing.SystemColors.Control
         Me.bfeInputType.Dock = System.Windows.Forms.DockStyle.Left
         Me.bfeInputType.EditorLeft = 3
-        Me.bfeInputType.EditorStyle = Braretix.Network.Win.Lon.BitFieldEditorStyle.BinarySwitch
+        Me.bfeInputType.EditorStyle = Braretix.Network.Win.Lon.BitFieldEditorStyle.CheckBox
         Me.bfeInputType.FieldNameVisible = False
         Me.bfeInputType.LabelOff = "Pulse count input"
         Me.bfeInputType.LabelOn = "Normal digital input"
         Me.bfeInputType.Location = New System.Drawing.Point(0, 0)
         Me.bfeInputType.Name = "bfeInputType"
         Me.bfeInputType.ObjectQuery = "IsPulsed"
-        Me.bfeInputType.OffValue = Braretix.Network.Win.Lon.BitFieldEditorOffValue.OnValue
+        Me.bfeInputType.OffValue = Braretix.Network.Win.Lon.BitFieldEditorOffValue.NonZero
         Me.bfeInputType.Size = New System.Drawing.Size(357, 22)
         Me.bfeInputType.TabIndex = 0
         '

@@ -283,7 +283,7 @@ Public Class HardwareInputConfiguration
         Me.veMinValue.Margin = New System.Windows.Forms.Padding(3, Me.veMinValue.Margin.Top, _
                                                                 Me.veMinValue.Margin.Right, _
                                                                 Me.veMinValue.Margin.Bottom)
-        Me.m_Resource.MinValue.ChangeFormat(New Network.Data.Lon.TypeFormatInfo(Network.Data.Lon.Drf.NodeType.Long))
+        Me.m_Resource.MinValue.ChangeFormat(New Network.Data.Lon.TypeFormatInfo(Network.Data.Lon.Drf.NodeType.SignedLong))
         Me.veMinValue.ReloadValue()
 
         Me.veMaxValue.FieldName = "Max value:"
@@ -294,7 +294,7 @@ Public Class HardwareInputConfiguration
         Me.veMaxValue.Margin = New System.Windows.Forms.Padding(3, Me.veMaxValue.Margin.Top, _
                                                                 Me.veMaxValue.Margin.Right, _
                                                                 Me.veMaxValue.Margin.Bottom)
-        Me.m_Resource.MaxValue.ChangeFormat(New Network.Data.Lon.TypeFormatInfo(Network.Data.Lon.Drf.NodeType.Long))
+        Me.m_Resource.MaxValue.ChangeFormat(New Network.Data.Lon.TypeFormatInfo(Network.Data.Lon.Drf.NodeType.SignedLong))
         Me.veMaxValue.ReloadValue()
 
         Me.veInputMin.ProgrammerVisible = True
@@ -352,7 +352,7 @@ Public Class HardwareInputConfiguration
         Me.veMinValue.Margin = New System.Windows.Forms.Padding(22, Me.veMinValue.Margin.Top, _
                                                                 Me.veMinValue.Margin.Right, _
                                                                 Me.veMinValue.Margin.Bottom)
-        Me.m_Resource.MinValue.ChangeFormat(New Network.Data.Lon.TypeFormatInfo(Network.Data.Lon.Drf.NodeType.Long))
+        Me.m_Resource.MinValue.ChangeFormat(New Network.Data.Lon.TypeFormatInfo(Network.Data.Lon.Drf.NodeType.SignedLong))
         Me.veMinValue.ReloadValue()
 
         Me.veMaxValue.FieldName = "ON value:"
@@ -364,7 +364,7 @@ Public Class HardwareInputConfiguration
                                                                 Me.veMaxValue.Margin.Right, _
                                                                 Me.veMaxValue.Margin.Bottom)
 
-        Me.m_Resource.MaxValue.ChangeFormat(New Network.Data.Lon.TypeFormatInfo(Network.Data.Lon.Drf.NodeType.Long))
+        Me.m_Resource.MaxValue.ChangeFormat(New Network.Data.Lon.TypeFormatInfo(Network.Data.Lon.Drf.NodeType.SignedLong))
         Me.veMaxValue.ReloadValue()
 
         Me.veInputMin.ProgrammerVisible = False

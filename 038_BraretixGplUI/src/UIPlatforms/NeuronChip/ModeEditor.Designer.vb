@@ -146,7 +146,7 @@ Namespace UIPlatforms.NeuronChip
             'veMode
             '
             Me.veMode.EditorLeft = 5
-            Me.veMode.EditorStyle = Braretix.Network.Win.Lon.BitFieldEditorStyle.RadioButtons
+            Me.veMode.EditorStyle = Braretix.Network.Win.Lon.BitFieldEditorStyle.RadioButtonHorizontal
             Me.veMode.FieldNameVisible = False
             Me.veMode.LabelOff = "Automatic"
             Me.veMode.LabelOn = "Manual"

@@ -26,7 +26,7 @@ Public Class NetworkFieldGenerator
         Dim userNodeInfo As New UserNodeInfo
         userNodeInfo.SetName(currentField.Name)
         userNodeInfo.SetSize(3)
-        userNodeInfo.SetType(NodeType.Char)
+        userNodeInfo.SetType(NodeType.UnsignedChar)
         userNodeInfo.SetCustomUnits(format.Text)
         ' These defaults are the signed 24-bit range, matching the 3-byte size set above.
         Dim minimum As Double = -8388608
@@ -56,7 +56,7 @@ Public Class NetworkFieldGenerator
         Dim userNodeInfo As New UserNodeInfo()
         userNodeInfo.SetName(currentField.Name)
         userNodeInfo.SetSize(1)
-        userNodeInfo.SetType(NodeType.Bit)
+        userNodeInfo.SetType(NodeType.BitField)
         Dim enumerationInfo As New EnumerationInfo()
         enumerationInfo.Members.Add(0, New EnumMemberInfo(0, format.FalseText))
         enumerationInfo.Members.Add(1, New EnumMemberInfo(1, format.TrueText))
@@ -108,7 +108,7 @@ Public Class NetworkFieldGenerator
         Dim userNodeInfo As New UserNodeInfo()
         userNodeInfo.SetName(currentField.Name)
         userNodeInfo.SetSize(currentField.NodeInfo.Size)
-        userNodeInfo.SetType(NodeType.Bit)
+        userNodeInfo.SetType(NodeType.BitField)
 
         'Preserve the order of enumeration
         enumeration.Members.SortByValue()

@@ -137,7 +137,7 @@ Partial Class NetworkVariableInputConfiguration
         Me.bfePersistent.Location = New System.Drawing.Point(11, 47)
         Me.bfePersistent.Name = "bfePersistent"
         Me.bfePersistent.ObjectQuery = "Mode"
-        Me.bfePersistent.OffValue = Braretix.Network.Win.Lon.BitFieldEditorOffValue.Unknown
+        Me.bfePersistent.OffValue = Braretix.Network.Win.Lon.BitFieldEditorOffValue.Zero
         Me.bfePersistent.OffValueCustom = 2
         Me.bfePersistent.Size = New System.Drawing.Size(496, 20)
         Me.bfePersistent.TabIndex = 1

@@ -98,7 +98,7 @@ Namespace UIPlatforms.NeuronChip
 			RegisterObjectProperty(GetType(GlobalConstant), prop)
 
 			prop = New ShapePropertyInfo("TimeBase", GetType(TimerIntervalType), AddressOf OnGetTimerIntervalTypeValue, AddressOf OnSetTimerIntervalTypeValue, "The time base of the timer.", "Design", Nothing)
-			prop.DefaultValue = TimerIntervalType.Seconds
+			prop.DefaultValue = TimerIntervalType.Second
 			RegisterObjectProperty(GetType(Timer), prop)
 
 			prop = New ShapePropertyInfo("Format", GetType(String), AddressOf OnGetNvFormatValue, AddressOf OnSetNvFormatValue, "The format apply to the variable.", "Design", Nothing)
@@ -186,7 +186,7 @@ Namespace UIPlatforms.NeuronChip
 
 			' This is decided once, when actions are created. A device whose TypeChange support
 			' changes later does not add or remove the menu entry.
-			If (DirectCast(Application.DevicePlatform.Device, INetworkObject).GetService(Of ILonService)().IsFeatureSupported(ServerFeature.TypeChange) = True) Then
+			If (DirectCast(Application.DevicePlatform.Device, INetworkObject).GetService(Of ILonService)().IsFeatureSupported(ServerFeature.NetworkVariableChangeType) = True) Then
 				RegisterObjectAction(GetType(NetworkVariable), action)
 			End If
 
@@ -470,7 +470,7 @@ Namespace UIPlatforms.NeuronChip
 
 					' A server without NvTypeFormatSync needs the device online to change a type.
 					' With that feature, the change is allowed while offline.
-					If lonService.IsFeatureSupported(ServerFeature.NvTypeFormatSync) = False AndAlso lonService.State <> DeviceState.Online Then
+					If lonService.IsFeatureSupported(ServerFeature.NetworkVariableChangeFormat) = False AndAlso lonService.State <> DeviceState.Online Then
 						MessageBox.Show(String.Format(UI_Strings.NeuronChipUIPlatform_OnNetworkVariableChangeType_DeviceMustBeOnline), ApplicationInformation.ApplicationName, MessageBoxButtons.OK, MessageBoxIcon.Error)
 						Return
 					End If
@@ -862,7 +862,7 @@ Namespace UIPlatforms.NeuronChip
                 ' The format is built with no file scope and the connected device's program ID.
                 ' This needs Device to be a LonDevice. It differs from the network variable format
                 ' setter, which passes only the name.
-                Dim formatInfo As TypeFormatInfo = New TypeFormatInfo(CStr(value), Drf.FileScope.None, DirectCast(Application.DevicePlatform.Device, LonDevice).ProgramId)
+                Dim formatInfo As TypeFormatInfo = New TypeFormatInfo(CStr(value), Drf.FileScope.Standard, DirectCast(Application.DevicePlatform.Device, LonDevice).ProgramId)
                 pressureModule.Format = formatInfo
                 ' SetResourceFormat is called with False, like the flow setter.
                 pressureModule.SetResourceFormat(False)
@@ -925,7 +925,7 @@ Namespace UIPlatforms.NeuronChip
 
             If flowModule IsNot Nothing Then
                 ' This uses the same scope and program ID as the pressure format setter.
-                Dim formatInfo As TypeFormatInfo = New TypeFormatInfo(CStr(value), Drf.FileScope.None, DirectCast(Application.DevicePlatform.Device, LonDevice).ProgramId)
+                Dim formatInfo As TypeFormatInfo = New TypeFormatInfo(CStr(value), Drf.FileScope.Standard, DirectCast(Application.DevicePlatform.Device, LonDevice).ProgramId)
                 flowModule.Format = formatInfo
                 flowModule.SetResourceFormat(False)
             End If

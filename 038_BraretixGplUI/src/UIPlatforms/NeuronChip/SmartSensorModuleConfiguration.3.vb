@@ -24,30 +24,30 @@ Namespace UIPlatforms.NeuronChip
             ' VVU it is only enabled and keeps its checked state. A type not listed leaves all
             ' these controls as they were.
             Select Case CType(m_Resource.ModuleType, ConfigurationProperty).Value
-                Case SmartSensorModuleType.GenericSensor
+                Case SmartSensorModuleType.EcSmartSensor100
                     btnFanSpeed.Visible = False
                     btnHvacMode.Visible = False
 
                     bfeHomePageFlag3.Checked = False
                     bfeHomePageFlag3.Enabled = False
 
-                Case SmartSensorModuleType.FCU
+                Case SmartSensorModuleType.EcSmartSensorFC
                     btnFanSpeed.Visible = True
                     btnHvacMode.Visible = True
                     bfeHomePageFlag3.Checked = False
                     bfeHomePageFlag3.Enabled = False
 
-                Case SmartSensorModuleType.HUA
+                Case SmartSensorModuleType.EcSmartSensorFCCF
                     btnFanSpeed.Visible = True
                     btnHvacMode.Visible = False
                     bfeHomePageFlag3.Enabled = True
 
-                Case SmartSensorModuleType.VVU
+                Case SmartSensorModuleType.EcSmartSensorVAV
                     btnFanSpeed.Visible = True
                     btnHvacMode.Visible = False
                     bfeHomePageFlag3.Enabled = True
 
-                Case SmartSensorModuleType.FreeSpace
+                Case SmartSensorModuleType.EcSmartSensor200
                     btnFanSpeed.Visible = False
                     btnHvacMode.Visible = False
                     bfeHomePageFlag3.Checked = False
@@ -70,7 +70,7 @@ Namespace UIPlatforms.NeuronChip
                 ' When field 8 of the remote setpoint pot config is set, min and max are a shift
                 ' around zero, not absolute temperatures. Only the 1.8 factor applies and the 32
                 ' offset is left out, so ±10 °C becomes ±18 °F.
-                If CBool(CType(m_Resource.GetSmartSensorOutputResource(SmartSensorOutputType.RemoteSetpointPot).ComInputConfig, ConfigurationProperty).RootFieldNode.Nodes(8).Value) Then
+                If CBool(CType(m_Resource.GetSmartSensorOutputResource(SmartSensorOutputType.Setpoint).ComInputConfig, ConfigurationProperty).RootFieldNode.Nodes(8).Value) Then
                     SetRangesForEditor(veComInputConfigMinRange1, 1.8, 0, "0.#", CDbl(-18), CDbl(0), "°F")
                     SetRangesForEditor(veComInputConfigMaxRange1, 1.8, 0, "0.#", CDbl(0), CDbl(18), "°F")
 
@@ -85,7 +85,7 @@ Namespace UIPlatforms.NeuronChip
 
             Else
 
-                If CBool(CType(m_Resource.GetSmartSensorOutputResource(SmartSensorOutputType.RemoteSetpointPot).ComInputConfig, ConfigurationProperty).RootFieldNode.Nodes(8).Value) Then
+                If CBool(CType(m_Resource.GetSmartSensorOutputResource(SmartSensorOutputType.Setpoint).ComInputConfig, ConfigurationProperty).RootFieldNode.Nodes(8).Value) Then
                     SetRangesForEditor(veComInputConfigMinRange1, CDbl(1), CDbl(0), "0.#", CDbl(-10), CDbl(0), "°C")
                     SetRangesForEditor(veComInputConfigMaxRange1, CDbl(1), CDbl(0), "0.#", CDbl(0), CDbl(10), "°C")
 
@@ -148,7 +148,7 @@ Namespace UIPlatforms.NeuronChip
         ''' nothing is added.
         ''' </summary>
         Private Sub AddEnumMember()
-            Dim lSsModuleConfig = m_Resource.GetSmartSensorOutputResource(SmartSensorOutputType.RemoteSetpointExternal2)
+            Dim lSsModuleConfig = m_Resource.GetSmartSensorOutputResource(SmartSensorOutputType.HvacMode)
             If lSsModuleConfig Is Nothing = False Then
                 Dim lSsModuleEnumTreeNode = TryCast(CType(lSsModuleConfig.ComInputConfig, ConfigurationProperty).RootFieldNode.Nodes(1), Braretix.Network.Data.Lon.Drf.EnumTreeNode)
                 If lSsModuleEnumTreeNode Is Nothing = False Then
@@ -189,29 +189,29 @@ Namespace UIPlatforms.NeuronChip
         Private Sub SaveComInputConfig()
             AddEnumMember()
 
-            Dim lSsInput1Config = m_Resource.GetSmartSensorOutputResource(SmartSensorOutputType.LocalTemperature)
+            Dim lSsInput1Config = m_Resource.GetSmartSensorOutputResource(SmartSensorOutputType.Temp)
 
             CType(lSsInput1Config.ComInputConfig, ConfigurationProperty).RootFieldNode.Nodes(0).Value = 1
             CType(lSsInput1Config.ComInputConfig, ConfigurationProperty).RootFieldNode.Nodes(1).Value = 1
             CType(lSsInput1Config.ComInputConfig, ConfigurationProperty).RootFieldNode.Nodes(5).Value = 1
 
-            Dim lSsInput2Config = m_Resource.GetSmartSensorOutputResource(SmartSensorOutputType.RemoteSetpointPot)
+            Dim lSsInput2Config = m_Resource.GetSmartSensorOutputResource(SmartSensorOutputType.Setpoint)
             CType(lSsInput2Config.ComInputConfig, ConfigurationProperty).RootFieldNode.Nodes(0).Value = 1
             CType(lSsInput2Config.ComInputConfig, ConfigurationProperty).RootFieldNode.Nodes(1).Value = 2
 
             Select Case CType(m_Resource.ModuleType, ConfigurationProperty).Value
                 ' Only FCU, HUA and VVU get the external setpoint input. Only FCU also gets the
                 ' second one, set to value 6, which AddEnumMember ensures exists.
-                Case SmartSensorModuleType.FCU, SmartSensorModuleType.HUA, SmartSensorModuleType.VVU
-                    Dim lSsInput3Config = m_Resource.GetSmartSensorOutputResource(SmartSensorOutputType.RemoteSetpointExternal)
+                Case SmartSensorModuleType.EcSmartSensorFC, SmartSensorModuleType.EcSmartSensorFCCF, SmartSensorModuleType.EcSmartSensorVAV
+                    Dim lSsInput3Config = m_Resource.GetSmartSensorOutputResource(SmartSensorOutputType.FanSpeed)
                     CType(lSsInput3Config.ComInputConfig, ConfigurationProperty).RootFieldNode.Nodes(0).Value = 1
                     CType(lSsInput3Config.ComInputConfig, ConfigurationProperty).RootFieldNode.Nodes(1).Value = 3
 
             End Select
 
-            If CType(m_Resource.ModuleType, ConfigurationProperty).Value = SmartSensorModuleType.FCU Then
+            If CType(m_Resource.ModuleType, ConfigurationProperty).Value = SmartSensorModuleType.EcSmartSensorFC Then
 
-                Dim lSsInput4Config = m_Resource.GetSmartSensorOutputResource(SmartSensorOutputType.RemoteSetpointExternal2)
+                Dim lSsInput4Config = m_Resource.GetSmartSensorOutputResource(SmartSensorOutputType.HvacMode)
                 CType(lSsInput4Config.ComInputConfig, ConfigurationProperty).RootFieldNode.Nodes(0).Value = 1
                 CType(lSsInput4Config.ComInputConfig, ConfigurationProperty).RootFieldNode.Nodes(1).Value = 6
 
@@ -257,7 +257,7 @@ Namespace UIPlatforms.NeuronChip
             ' Each module type sets exactly one of home page nodes 7, 6, 5, 4 and 2 to 1 and
             ' clears the others. Node 3 is not written here.
             Select Case CType(m_Resource.ModuleType, ConfigurationProperty).Value
-                Case SmartSensorModuleType.GenericSensor
+                Case SmartSensorModuleType.EcSmartSensor100
                     ' Level1_4 is Checked ValueToConvert for Visu
                     CType(m_Resource.HomePageFlag, ConfigurationProperty).RootFieldNode.Nodes(7).Value = 1 'bfeHomePageFlag7
                     CType(m_Resource.HomePageFlag, ConfigurationProperty).RootFieldNode.Nodes(6).Value = 0 'bfeHomePageFlag6
@@ -265,7 +265,7 @@ Namespace UIPlatforms.NeuronChip
                     CType(m_Resource.HomePageFlag, ConfigurationProperty).RootFieldNode.Nodes(4).Value = 0 'bfeHomePageFlag4
                     CType(m_Resource.HomePageFlag, ConfigurationProperty).RootFieldNode.Nodes(2).Value = 0 'bfeHomePageFlag2
 
-                Case SmartSensorModuleType.FCU
+                Case SmartSensorModuleType.EcSmartSensorFC
                     ' Level7_10 is Checked ValueToConvert for Visu
                     CType(m_Resource.HomePageFlag, ConfigurationProperty).RootFieldNode.Nodes(7).Value = 0 'bfeHomePageFlag7
                     CType(m_Resource.HomePageFlag, ConfigurationProperty).RootFieldNode.Nodes(6).Value = 1 'bfeHomePageFlag6
@@ -276,7 +276,7 @@ Namespace UIPlatforms.NeuronChip
                     bfeHomePageFlag3.Checked = False
                     bfeHomePageFlag3.Enabled = False
 
-                Case SmartSensorModuleType.HUA
+                Case SmartSensorModuleType.EcSmartSensorFCCF
                     ' Level5_10 is Checked ValueToConvert for Visu
                     CType(m_Resource.HomePageFlag, ConfigurationProperty).RootFieldNode.Nodes(7).Value = 0 'bfeHomePageFlag7
                     CType(m_Resource.HomePageFlag, ConfigurationProperty).RootFieldNode.Nodes(6).Value = 0 'bfeHomePageFlag6
@@ -286,7 +286,7 @@ Namespace UIPlatforms.NeuronChip
 
                     bfeHomePageFlag3.Enabled = True
 
-                Case SmartSensorModuleType.VVU
+                Case SmartSensorModuleType.EcSmartSensorVAV
                     ' Level6_10 is Checked ValueToConvert for Visu
                     CType(m_Resource.HomePageFlag, ConfigurationProperty).RootFieldNode.Nodes(7).Value = 0 'bfeHomePageFlag7
                     CType(m_Resource.HomePageFlag, ConfigurationProperty).RootFieldNode.Nodes(6).Value = 0 'bfeHomePageFlag6
@@ -296,7 +296,7 @@ Namespace UIPlatforms.NeuronChip
 
                     bfeHomePageFlag3.Enabled = True
 
-                Case SmartSensorModuleType.FreeSpace
+                Case SmartSensorModuleType.EcSmartSensor200
                     ' All Levels Unchecked
                     CType(m_Resource.HomePageFlag, ConfigurationProperty).RootFieldNode.Nodes(7).Value = 0 'bfeHomePageFlag7
                     CType(m_Resource.HomePageFlag, ConfigurationProperty).RootFieldNode.Nodes(6).Value = 0 'bfeHomePageFlag6

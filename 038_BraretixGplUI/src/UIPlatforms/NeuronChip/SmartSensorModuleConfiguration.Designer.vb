@@ -512,7 +512,7 @@ Namespace UIPlatforms.NeuronChip
             'bfeHomePageFlag15
             '
             Me.bfeHomePageFlag15.EditorLeft = 3
-            Me.bfeHomePageFlag15.EditorStyle = Braretix.Network.Win.Lon.BitFieldEditorStyle.SingleRadioButton
+            Me.bfeHomePageFlag15.EditorStyle = Braretix.Network.Win.Lon.BitFieldEditorStyle.CheckBox
             Me.bfeHomePageFlag15.FieldNameVisible = False
             Me.bfeHomePageFlag15.LabelOn = "Room temperature"
             Me.bfeHomePageFlag15.Location = New System.Drawing.Point(6, 18)
@@ -525,7 +525,7 @@ Namespace UIPlatforms.NeuronChip
             'bfeHomePageFlag14
             '
             Me.bfeHomePageFlag14.EditorLeft = 3
-            Me.bfeHomePageFlag14.EditorStyle = Braretix.Network.Win.Lon.BitFieldEditorStyle.SingleRadioButton
+            Me.bfeHomePageFlag14.EditorStyle = Braretix.Network.Win.Lon.BitFieldEditorStyle.CheckBox
             Me.bfeHomePageFlag14.FieldNameVisible = False
             Me.bfeHomePageFlag14.LabelOn = "Setpoint"
             Me.bfeHomePageFlag14.Location = New System.Drawing.Point(6, 42)
@@ -538,7 +538,7 @@ Namespace UIPlatforms.NeuronChip
             'bfeHomePageFlag10
             '
             Me.bfeHomePageFlag10.EditorLeft = 3
-            Me.bfeHomePageFlag10.EditorStyle = Braretix.Network.Win.Lon.BitFieldEditorStyle.SingleRadioButton
+            Me.bfeHomePageFlag10.EditorStyle = Braretix.Network.Win.Lon.BitFieldEditorStyle.CheckBox
             Me.bfeHomePageFlag10.FieldNameVisible = False
             Me.bfeHomePageFlag10.LabelOn = "Welcome message"
             Me.bfeHomePageFlag10.Location = New System.Drawing.Point(6, 68)
@@ -750,14 +750,14 @@ Namespace UIPlatforms.NeuronChip
             Me.bfeHomePageFlag9.Location = New System.Drawing.Point(7, 19)
             Me.bfeHomePageFlag9.Name = "bfeHomePageFlag9"
             Me.bfeHomePageFlag9.ObjectQuery = "HomePageFlag/RootFieldNode/Nodes(9)"
-            Me.bfeHomePageFlag9.OffValue = Braretix.Network.Win.Lon.BitFieldEditorOffValue.MinusOne
+            Me.bfeHomePageFlag9.OffValue = Braretix.Network.Win.Lon.BitFieldEditorOffValue.Custom
             Me.bfeHomePageFlag9.Size = New System.Drawing.Size(138, 16)
             Me.bfeHomePageFlag9.TabIndex = 0
             '
             'bfeComInputConfigSetpointOffset1
             '
             Me.bfeComInputConfigSetpointOffset1.EditorLeft = 110
-            Me.bfeComInputConfigSetpointOffset1.EditorStyle = Braretix.Network.Win.Lon.BitFieldEditorStyle.SingleRadioButton
+            Me.bfeComInputConfigSetpointOffset1.EditorStyle = Braretix.Network.Win.Lon.BitFieldEditorStyle.CheckBox
             Me.bfeComInputConfigSetpointOffset1.FieldName = "Setpoint:"
             Me.bfeComInputConfigSetpointOffset1.LabelOff = "Absolute"
             Me.bfeComInputConfigSetpointOffset1.LabelOn = "Relative"
@@ -842,7 +842,7 @@ Namespace UIPlatforms.NeuronChip
             'bfeUseSiTempUnit
             '
             Me.bfeUseSiTempUnit.EditorLeft = 3
-            Me.bfeUseSiTempUnit.EditorStyle = Braretix.Network.Win.Lon.BitFieldEditorStyle.SingleRadioButton
+            Me.bfeUseSiTempUnit.EditorStyle = Braretix.Network.Win.Lon.BitFieldEditorStyle.CheckBox
             Me.bfeUseSiTempUnit.FieldName = ""
             Me.bfeUseSiTempUnit.FieldNameVisible = False
             Me.bfeUseSiTempUnit.LabelOff = "U.S."
@@ -933,18 +933,18 @@ Namespace UIPlatforms.NeuronChip
             '
             'bfeDisplayFlag0
             '
-            CheckBoxlListItem1.ControlAction = Braretix.Win.CheckBoxControlAction.EnableDisable
+            CheckBoxlListItem1.ControlAction = Braretix.Win.CheckBoxControlAction.EnabledWhenChecked
             CheckBoxlListItem1.ControlItem = Me.ogbCustomValues
-            CheckBoxlListItem2.ControlAction = Braretix.Win.CheckBoxControlAction.EnableDisable
+            CheckBoxlListItem2.ControlAction = Braretix.Win.CheckBoxControlAction.EnabledWhenChecked
             CheckBoxlListItem2.ControlItem = Me.gbScrollingDisplay
-            CheckBoxlListItem3.ControlAction = Braretix.Win.CheckBoxControlAction.VisibleNotVisible
+            CheckBoxlListItem3.ControlAction = Braretix.Win.CheckBoxControlAction.VisibleWhenChecked
             CheckBoxlListItem3.ControlItem = Me.gbStaticDisplay
             Me.bfeDisplayFlag0.ControlList.Add(CheckBoxlListItem1)
             Me.bfeDisplayFlag0.ControlList.Add(CheckBoxlListItem2)
             Me.bfeDisplayFlag0.ControlList.Add(CheckBoxlListItem3)
             Me.bfeDisplayFlag0.ControlListEnabled = True
             Me.bfeDisplayFlag0.EditorLeft = 3
-            Me.bfeDisplayFlag0.EditorStyle = Braretix.Network.Win.Lon.BitFieldEditorStyle.SingleRadioButton
+            Me.bfeDisplayFlag0.EditorStyle = Braretix.Network.Win.Lon.BitFieldEditorStyle.CheckBox
             Me.bfeDisplayFlag0.FieldNameVisible = False
             Me.bfeDisplayFlag0.LabelOff = "Static display"
             Me.bfeDisplayFlag0.LabelOn = "Rolling display"

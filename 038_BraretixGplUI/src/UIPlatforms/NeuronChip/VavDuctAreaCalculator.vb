@@ -157,7 +157,7 @@ Public Class VavDuctAreaCalculator
     Private Sub CalculateDuctArea()
         If rbRound.Checked Then
             Dim duct As Double = CDbl(CType(m_DuctDiameter, ObjectProperty).Value)
-            If m_UIPlatform.Application.ProjectManager.Project.MeasurementSystem = MeasurementSystem.Imperial Then
+            If m_UIPlatform.Application.ProjectManager.Project.MeasurementSystem = MeasurementSystem.US Then
                 ' Imperial lengths are entered in inches but the area is in square feet, so inches
                 ' are divided by 12 first. For example, 12 in gives 1 ft, so the area is π/4 ≈
                 ' 0.79 sq ft. Metric values are meters to square meters and need no conversion.
@@ -168,7 +168,7 @@ Public Class VavDuctAreaCalculator
         Else
             Dim ductHeight As Double = CDbl(CType(m_DuctHeigh, ObjectProperty).Value)
             Dim ductWidth As Double = CDbl(CType(m_DuctWidth, ObjectProperty).Value)
-            If m_UIPlatform.Application.ProjectManager.Project.MeasurementSystem = MeasurementSystem.Imperial Then
+            If m_UIPlatform.Application.ProjectManager.Project.MeasurementSystem = MeasurementSystem.US Then
                 ductHeight = ductHeight / 12
                 ductWidth = ductWidth / 12
             End If

@@ -164,7 +164,7 @@ Partial Public Class VavFlowSensorConfiguration
         ' K-factor formats stay unchanged.
         If m_NvoAirFLow.Format.FormatName.Equals("SNVT_flow#SI") = True Then
             m_FlowResource.NominalAirFlow.ChangeFormat(New TypeFormatInfo("SCPTnomAirFlow#SI"))
-            m_FlowResource.KFactor.ChangeFormat(New TypeFormatInfo("UCPTkfactor#SI", Drf.FileScope.Local, CType(m_UIPlatform.Application.DevicePlatform.Device, Braretix.Network.Data.Lon.LonDevice).ProgramId))
+            m_FlowResource.KFactor.ChangeFormat(New TypeFormatInfo("UCPTkfactor#SI", Drf.FileScope.Product, CType(m_UIPlatform.Application.DevicePlatform.Device, Braretix.Network.Data.Lon.LonDevice).ProgramId))
             ' Within each format branch, the hi-point calibration and the flow command use the
             ' same range.
             m_HiPointCalibration = New Drf.ScalarTreeNode(Nothing, siDiffPressure, 0, 65535, 1, 0, 0)
@@ -177,12 +177,12 @@ Partial Public Class VavFlowSensorConfiguration
             m_FlowCommand = New Drf.ScalarTreeNode(Nothing, siDiffPressure, 0, 235926, 1, 0, 0)
         ElseIf m_NvoAirFLow.Format.FormatName.Equals("SNVT_flow#US") = True Then
             m_FlowResource.NominalAirFlow.ChangeFormat(New TypeFormatInfo("SCPTnomAirFlow#US"))
-            m_FlowResource.KFactor.ChangeFormat(New TypeFormatInfo("UCPTkfactor#US", Drf.FileScope.Local, CType(m_UIPlatform.Application.DevicePlatform.Device, Braretix.Network.Data.Lon.LonDevice).ProgramId))
+            m_FlowResource.KFactor.ChangeFormat(New TypeFormatInfo("UCPTkfactor#US", Drf.FileScope.Product, CType(m_UIPlatform.Application.DevicePlatform.Device, Braretix.Network.Data.Lon.LonDevice).ProgramId))
             m_HiPointCalibration = New Drf.ScalarTreeNode(Nothing, siDiffPressure, 0, 138862, 1, 0, 0)
             m_FlowCommand = New Drf.ScalarTreeNode(Nothing, siDiffPressure, 0, 138862, 1, 0, 0)
         End If
 
-        If m_UIPlatform.Application.ProjectManager.Project.MeasurementSystem = Network.Data.MeasurementSystem.SI Then
+        If m_UIPlatform.Application.ProjectManager.Project.MeasurementSystem = Network.Data.MeasurementSystem.Metric Then
             m_FlowResource.DuctArea.ChangeFormat(New TypeFormatInfo("SNVT_area#SI"))
         Else
             m_FlowResource.DuctArea.ChangeFormat(New TypeFormatInfo("SNVT_area#US"))
@@ -361,7 +361,7 @@ Partial Public Class VavFlowSensorConfiguration
         ' The area is converted only when the project's measurement system differs from the units
         ' of the air flow format.
         If m_NvoAirFLow.Format.FormatName.Equals("SNVT_flow#US") = True Then
-            If m_UIPlatform.Application.ProjectManager.Project.MeasurementSystem = Network.Data.MeasurementSystem.SI Then
+            If m_UIPlatform.Application.ProjectManager.Project.MeasurementSystem = Network.Data.MeasurementSystem.Metric Then
                 area = Math.Round(area * 10.76391042D, 2)
             End If
             ' The pitot editor's minimum of 0.00001 keeps the rounded divisor above zero. A zero

@@ -152,7 +152,7 @@ Public Class WirelessModuleConfiguration
     Private Sub SaveValues()
         For Each wirelessInput As NeuronChipWirelessInputResource In m_WirelessInputs
             Select Case wirelessInput.InputType
-                Case WirelessModuleInputType.SpaceTemp
+                Case WirelessModuleInputType.Temp
                     CType(wirelessInput.ComInputConfig.RootFieldNode.Nodes.Item(NodeIndex.DataSelect), ObjectProperty).Value = 4 'Temp
 
                     ' A MotionDetector360 shows no offset group, so its temperature offset is
@@ -166,11 +166,11 @@ Public Class WirelessModuleConfiguration
                     ' The LUX member must exist in the DataSelect enum before 7 is written to it.
                     AddComInputSelectionEnum(wirelessInput)
                     CType(wirelessInput.ComInputConfig.RootFieldNode.Nodes.Item(NodeIndex.DataSelect), ObjectProperty).Value = 7 'Lux
-                Case WirelessModuleInputType.Humidity
+                Case WirelessModuleInputType.RH
                     CType(wirelessInput.ComInputConfig.RootFieldNode.Nodes.Item(NodeIndex.DataSelect), ObjectProperty).Value = 5 'Humidity
                 Case WirelessModuleInputType.Setpoint
                     CType(wirelessInput.ComInputConfig.RootFieldNode.Nodes.Item(NodeIndex.DataSelect), ObjectProperty).Value = 2 'Setpoint
-                Case WirelessModuleInputType.SetpointOffset
+                Case WirelessModuleInputType.Setpoint
                     CType(wirelessInput.ComInputConfig.RootFieldNode.Nodes.Item(NodeIndex.DataSelect), ObjectProperty).Value = 1 'SetpointOffset
             End Select
             CType(wirelessInput.ComInputConfig.RootFieldNode.Nodes.Item(NodeIndex.SetpointIsOffset), ObjectProperty).Value = 1 'Enable by default because only setpoint offset is supported
@@ -244,7 +244,7 @@ Public Class WirelessModuleConfiguration
         Dim baseQuery As String = "GetWirelessInputResource(" & input.Index & ")" & "/ComInputConfig/RootFieldNode/Nodes("
 
         Select Case input.InputType
-            Case WirelessModuleInputType.SpaceTemp
+            Case WirelessModuleInputType.Temp
                 If Resource.ModuleType.Value = WirelessModuleType.UniversalSwitch Then
                     ' On a UniversalSwitch each SpaceTemp input takes the next hidden Digital
                     ' group, A to D, in relationship order. A fifth such input gets no editor.
@@ -272,14 +272,14 @@ Public Class WirelessModuleConfiguration
                     gbDigitalA.ProgrammerVisible = False
                     veDigitalOffsetA.ObjectQuery = baseQuery & CStr(NodeIndex.Offset) & ")"
                 End If
-            Case WirelessModuleInputType.Humidity
+            Case WirelessModuleInputType.RH
                 gbHumidity.ProgrammerVisible = True
                 veHumidityOffset.ObjectQuery = baseQuery & CStr(NodeIndex.Offset) & ")"
             Case WirelessModuleInputType.Setpoint
                 gbSetpoint.ProgrammerVisible = True
                 veSetpointMinRange.ObjectQuery = baseQuery & CStr(NodeIndex.MinRange) & ")"
                 veSetpointMaxRange.ObjectQuery = baseQuery & CStr(NodeIndex.MaxRange) & ")"
-            Case WirelessModuleInputType.SetpointOffset
+            Case WirelessModuleInputType.Setpoint
                 gbSpaceTemp.ProgrammerVisible = True
                 veSpaceTempOffset.ObjectQuery = baseQuery & CStr(NodeIndex.Offset) & ")"
         End Select
@@ -311,7 +311,7 @@ Public Class WirelessModuleConfiguration
     End Function
 
     Private Sub SetSetpointRangeAndUnit()
-        If UIPlatform.Application.ProjectManager.Project.MeasurementSystem = MeasurementSystem.USUnit Then
+        If UIPlatform.Application.ProjectManager.Project.MeasurementSystem = MeasurementSystem.US Then
             ' The 1.8 scaling has no offset because these are temperature differences, not
             ' absolute temperatures. The °F limits are the °C limits times 1.8, so 10 becomes 18.
             SetRangesForEditor(veSetpointMinRange, 1.8R, 0.0R, "0.#", -18, 0, "°F")
@@ -327,7 +327,7 @@ Public Class WirelessModuleConfiguration
     End Sub
 
     Private Sub SetSpaceTempOffsetRangeAndUnit()
-        If UIPlatform.Application.ProjectManager.Project.MeasurementSystem = MeasurementSystem.USUnit Then
+        If UIPlatform.Application.ProjectManager.Project.MeasurementSystem = MeasurementSystem.US Then
             ' 13 °C times 1.8 is 23.4, so the °F limit is 23.
             SetRangesForEditor(veSpaceTempOffset, 1.8R, 0.0R, "0.#", -23, 23, "°F")
         Else

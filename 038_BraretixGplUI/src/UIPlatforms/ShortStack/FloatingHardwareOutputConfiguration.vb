@@ -91,7 +91,7 @@ Public Class FloatingHardwareOutputConfiguration
     Private Function CanBeConfiguredAsFloatingOutput(outputIndex As Integer) As Boolean
         Dim outputComponent As HardwareOutputComponent = CType(CType(Resource.DevicePlatform, ShortStackPlatform).DeviceTemplate.GetComponent(GetType(HardwareOutputComponent)), HardwareOutputComponent)
 
-        If outputComponent Is Nothing OrElse (outputComponent.GetHardwareOutputFeatures(outputIndex) And HardwareOutputFeatures.FloatingOutput) = 0 Then
+        If outputComponent Is Nothing OrElse (outputComponent.GetHardwareOutputFeatures(outputIndex) And HardwareOutputFeatures.Floating) = 0 Then
             Return False
         End If
 

@@ -304,7 +304,7 @@ Partial Class HardwareInputConfiguration
         Me.peTransTableY1.Size = New System.Drawing.Size(146, 25)
         Me.peTransTableY1.TabIndex = 18
         Me.peTransTableY1.UnitsChangeable = False
-        Me.peTransTableY1.UnitsDisplayMode = Braretix.Network.Win.UnitsDisplayMode.None
+        Me.peTransTableY1.UnitsDisplayMode = Braretix.Network.Win.UnitsDisplayMode.Hidden
         '
         'peTransTableY2
         '
@@ -320,7 +320,7 @@ Partial Class HardwareInputConfiguration
         Me.peTransTableY2.Size = New System.Drawing.Size(146, 25)
         Me.peTransTableY2.TabIndex = 19
         Me.peTransTableY2.UnitsChangeable = False
-        Me.peTransTableY2.UnitsDisplayMode = Braretix.Network.Win.UnitsDisplayMode.None
+        Me.peTransTableY2.UnitsDisplayMode = Braretix.Network.Win.UnitsDisplayMode.Hidden
         '
         'Label2
         '
@@ -354,7 +354,7 @@ Partial Class HardwareInputConfiguration
         Me.peTransTableX1.RangeVisible = False
         Me.peTransTableX1.Size = New System.Drawing.Size(129, 25)
         Me.peTransTableX1.TabIndex = 5
-        Me.peTransTableX1.UnitsDisplayMode = Braretix.Network.Win.UnitsDisplayMode.None
+        Me.peTransTableX1.UnitsDisplayMode = Braretix.Network.Win.UnitsDisplayMode.Hidden
         '
         'peTransTableX2
         '
@@ -370,7 +370,7 @@ Partial Class HardwareInputConfiguration
         Me.peTransTableX2.RangeVisible = False
         Me.peTransTableX2.Size = New System.Drawing.Size(129, 25)
         Me.peTransTableX2.TabIndex = 6
-        Me.peTransTableX2.UnitsDisplayMode = Braretix.Network.Win.UnitsDisplayMode.None
+        Me.peTransTableX2.UnitsDisplayMode = Braretix.Network.Win.UnitsDisplayMode.Hidden
         '
         'lblSignal
         '
@@ -465,7 +465,7 @@ Partial Class HardwareInputConfiguration
         '
         Me.ObjectFlowLayoutPanel1.AutoSize = True
         Me.ObjectFlowLayoutPanel1.AutoSizeMode = System.Windows.Forms.AutoSizeMode.GrowAndShrink
-        Me.bpeFastPulse.EditingStyle = Braretix.Network.Win.BooleanEditingStyle.Dropdown
+        Me.bpeFastPulse.EditingStyle = Braretix.Network.Win.BooleanEditingStyle.ComboBox
         Me.ObjectFlowLayoutPanel1.Controls.Add(Me.peOutOfRange)
         Me.ObjectFlowLayoutPanel1.Controls.Add(Me.bpeFastPulse)
         Me.ObjectFlowLayoutPanel1.Controls.Add(Me.peMinimum)

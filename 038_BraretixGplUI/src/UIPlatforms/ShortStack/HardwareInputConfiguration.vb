@@ -107,22 +107,22 @@ Public Class HardwareInputConfiguration
             ' These fixed input ranges and units feed the lookup table editor. For a signal type
             ' not listed, the dialog keeps its own defaults.
             Select Case Me.Resource.SignalType.Value
-                Case InputSignalType.Resistor
+                Case InputSignalType.Resistance
                     dlg.InputMinValue = 0
                     dlg.InputMaxValue = 350000
                     dlg.InputUnits = UnitsManager.GetUnit(EngineeringUnits.Ohms)
-                Case InputSignalType.Digital
+                Case InputSignalType.Voltage0To5Volts
                     dlg.InputMinValue = 0
                     dlg.InputMaxValue = 5
-                    dlg.InputUnits = UnitsManager.GetUnit(EngineeringUnits.Voltage)
-                Case InputSignalType.Voltage
+                    dlg.InputUnits = UnitsManager.GetUnit(EngineeringUnits.Volts)
+                Case InputSignalType.Voltage0To10Volts
                     dlg.InputMinValue = 0
                     dlg.InputMaxValue = 10
-                    dlg.InputUnits = UnitsManager.GetUnit(EngineeringUnits.Voltage)
-                Case InputSignalType.Current
+                    dlg.InputUnits = UnitsManager.GetUnit(EngineeringUnits.Volts)
+                Case InputSignalType.Current0To20Milliamps
                     dlg.InputMinValue = 0
                     dlg.InputMaxValue = 20
-                    dlg.InputUnits = UnitsManager.GetUnit(EngineeringUnits.ElectricCurrent)
+                    dlg.InputUnits = UnitsManager.GetUnit(EngineeringUnits.Milliamperes)
             End Select
             dlg.LookupTableMode = LookupTableMode.NumericMode
             dlg.ShowDialog()
@@ -290,8 +290,8 @@ Public Class HardwareInputConfiguration
                     e.Cancel = True
                 End If
 
-            Case CDbl(InputSignalInterpretation.AdvancedTransTable)
-                If (m_Features And HardwareInputFeatures.AdvancedTransTable) <> HardwareInputFeatures.AdvancedTransTable Then
+            Case CDbl(InputSignalInterpretation.TransTable)
+                If (m_Features And HardwareInputFeatures.TransTable) <> HardwareInputFeatures.TransTable Then
                     e.Cancel = True
                 End If
 
@@ -330,16 +330,16 @@ Public Class HardwareInputConfiguration
     ''' </summary>
     Private Sub OnAddingSignalType(ByVal sender As Object, ByVal e As Braretix.Network.Win.AddingEnumMemberEventArgs)
         Select Case e.Item.NumericValue
-            Case CDbl(InputSignalType.Digital)
-                If (m_Features And HardwareInputFeatures.DigitalSignal) <> HardwareInputFeatures.DigitalSignal Then
+            Case CDbl(InputSignalType.Voltage0To5Volts)
+                If (m_Features And HardwareInputFeatures.Voltage0To5Volts) <> HardwareInputFeatures.Voltage0To5Volts Then
                     e.Cancel = True
                 End If
-            Case CDbl(InputSignalType.Voltage)
-                If (m_Features And HardwareInputFeatures.Voltage) <> HardwareInputFeatures.Voltage Then
+            Case CDbl(InputSignalType.Voltage0To10Volts)
+                If (m_Features And HardwareInputFeatures.Voltage0To10Volts) <> HardwareInputFeatures.Voltage0To10Volts Then
                     e.Cancel = True
                 End If
-            Case CDbl(InputSignalType.Current)
-                If (m_Features And HardwareInputFeatures.Current) <> HardwareInputFeatures.Current Then
+            Case CDbl(InputSignalType.Current0To20Milliamps)
+                If (m_Features And HardwareInputFeatures.Current0To20Milliamps) <> HardwareInputFeatures.Current0To20Milliamps Then
                     e.Cancel = True
                 End If
         End Select
@@ -380,7 +380,7 @@ Public Class HardwareInputConfiguration
             Case InputSignalInterpretation.TransTable
                 DisplayInterfaceForTransTable()
 
-            Case InputSignalInterpretation.AdvancedTransTable
+            Case InputSignalInterpretation.TransTable
                 DisplayInterfaceForMultiLeVel()
 
             Case InputSignalInterpretation.SetpointOffset
@@ -444,9 +444,9 @@ Public Class HardwareInputConfiguration
             selectedUnit = CType(Me.Resource.ResourceFormat, EngineeringUnitsFormat).Units.ShortName
         ElseIf selectedSignalInterpretation = InputSignalInterpretation.Thermistor OrElse selectedSignalInterpretation = InputSignalInterpretation.SetpointOffset Then
             If Me.Application.ProjectManager.Project.MeasurementSystem = MeasurementSystem.Metric Then
-                selectedUnit = UnitsManager.GetUnit(EngineeringUnits.Celcius).ShortName
+                selectedUnit = UnitsManager.GetUnit(EngineeringUnits.DegreesCelsius).ShortName
             Else
-                selectedUnit = UnitsManager.GetUnit(EngineeringUnits.Fahrenheit).ShortName
+                selectedUnit = UnitsManager.GetUnit(EngineeringUnits.DegreesFahrenheit).ShortName
             End If
         End If
 
@@ -487,9 +487,9 @@ Public Class HardwareInputConfiguration
 
         'Configure format/rounding numeric value for transtable and limits
         Select Case Me.Resource.SignalType.Value
-            Case InputSignalType.Resistor
+            Case InputSignalType.Resistance
                 SetRoundingPrecisionOfSignal("#,0")
-            Case InputSignalType.Current, InputSignalType.Voltage, InputSignalType.Digital
+            Case InputSignalType.Current0To20Milliamps, InputSignalType.Voltage0To10Volts, InputSignalType.Voltage0To5Volts
                 ' Up to four decimals for electrical signals; resistance is shown as whole
                 ' numbers. Other signal types keep whatever format was last set.
                 SetRoundingPrecisionOfSignal("#,0.####")
@@ -564,7 +564,7 @@ Public Class HardwareInputConfiguration
         Me.gbOutOfRangeManagement.Text = "Configuration"
 
         'Hides Supply Type
-        Me.bpeFastPulse.ProgrammerVisible = CBool((m_Features And HardwareInputFeatures.FastPulseSupply) = HardwareInputFeatures.FastPulseSupply)
+        Me.bpeFastPulse.ProgrammerVisible = CBool((m_Features And HardwareInputFeatures.FastPulse) = HardwareInputFeatures.FastPulse)
 
         Me.gbOutputConditionning.ProgrammerVisible = False
     End Sub

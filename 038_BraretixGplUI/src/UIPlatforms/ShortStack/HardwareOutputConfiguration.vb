@@ -95,26 +95,26 @@ Partial Public Class HardwareOutputConfiguration
         ' refused, whatever the features. Values not listed here, such as Unassigned, are always
         ' offered.
         Select Case cat
-            Case OutputSignalType.At_1_U
-                If (m_Features And HardwareOutputFeatures.At_1_U) = 0 Then
+            Case OutputSignalType.Analog0To10Volts
+                If (m_Features And HardwareOutputFeatures.Analog_0_10_V) = 0 Then
                     e.Cancel = True
                 End If
-            Case OutputSignalType.At_10_U
+            Case OutputSignalType.Floating
                 e.Cancel = True
-            Case OutputSignalType.At_10_I
-                If (m_Features And HardwareOutputFeatures.At_10_I) = 0 Then
+            Case OutputSignalType.Analog0To20Milliamps
+                If (m_Features And HardwareOutputFeatures.Analog_0_20_mA) = 0 Then
                     e.Cancel = True
                 End If
-            Case OutputSignalType.Pwm
-                If (m_Features And HardwareOutputFeatures.Pwm) = 0 Then
+            Case OutputSignalType.PulseWidthModulation
+                If (m_Features And HardwareOutputFeatures.PulseWidthModulation) = 0 Then
                     e.Cancel = True
                 End If
-            Case OutputSignalType.Binary
-                If (m_Features And HardwareOutputFeatures.Binary) = 0 Then
+            Case OutputSignalType.Digital
+                If (m_Features And HardwareOutputFeatures.Digital) = 0 Then
                     e.Cancel = True
                 End If
-            Case OutputSignalType.BacnetTable
-                If (m_Features And HardwareOutputFeatures.BacnetTable) = 0 Then
+            Case OutputSignalType.Pulse
+                If (m_Features And HardwareOutputFeatures.Pulse) = 0 Then
                     e.Cancel = True
                 End If
         End Select
@@ -140,13 +140,13 @@ Partial Public Class HardwareOutputConfiguration
         Select Case signalType
             ' Binary and BacnetTable share the digital layout. Case Else covers Unassigned and any
             ' other value, including At_10_U.
-            Case OutputSignalType.Binary, OutputSignalType.BacnetTable
+            Case OutputSignalType.Digital, OutputSignalType.Pulse
                 DisplayInterfaceForDigital()
-            Case OutputSignalType.Pwm
+            Case OutputSignalType.PulseWidthModulation
                 DisplayInterfaceForPulseWidthModulation()
-            Case OutputSignalType.At_1_U
+            Case OutputSignalType.Analog0To10Volts
                 DisplayInterfaceForAnalog0To10Volts()
-            Case OutputSignalType.At_10_I
+            Case OutputSignalType.Analog0To20Milliamps
                 DisplayInterfaceForAnalog0To20Milliamps()
             Case Else
                 DisplayInterfaceForUnassigned()
@@ -161,13 +161,13 @@ Partial Public Class HardwareOutputConfiguration
     ''' </summary>
     Private Sub DisplayInterfaceForDigital()
         ' Check if HOA is supported
-        If Resource.Properties("SignalType").Value = OutputSignalType.Binary AndAlso DirectCast(Resource, ResourceUsageInfo).DevicePlatform.SupportsRequirement("HOA") Then
+        If Resource.Properties("SignalType").Value = OutputSignalType.Digital AndAlso DirectCast(Resource, ResourceUsageInfo).DevicePlatform.SupportsRequirement("HOA") Then
             Me.peMinimum.ProgrammerVisible = True
             Me.peMinimum.PropertyName = "HOA OFF threshold:"
             Me.peMaximum.ProgrammerVisible = True
             Me.peMaximum.PropertyName = "HOA ON threshold:"
-            SetUnitAndRange(Me.peMinimum, 0, 12, UnitsManager.GetUnit(EngineeringUnits.Volt))
-            SetUnitAndRange(Me.peMaximum, 0, 12, UnitsManager.GetUnit(EngineeringUnits.Volt))
+            SetUnitAndRange(Me.peMinimum, 0, 12, UnitsManager.GetUnit(EngineeringUnits.Volts))
+            SetUnitAndRange(Me.peMaximum, 0, 12, UnitsManager.GetUnit(EngineeringUnits.Volts))
         Else
             Me.peMinimum.ProgrammerVisible = False
             Me.peMaximum.ProgrammerVisible = False
@@ -217,8 +217,8 @@ Partial Public Class HardwareOutputConfiguration
         Me.peCoolDownTime.ProgrammerVisible = False
         Me.pePwmPeriod.ProgrammerVisible = False
         Me.peReverseAction.ProgrammerVisible = True
-        SetUnitAndRange(Me.peMaximum, 0, 10, UnitsManager.GetUnit(EngineeringUnits.Volt))
-        SetUnitAndRange(Me.peMinimum, 0, 10, UnitsManager.GetUnit(EngineeringUnits.Volt))
+        SetUnitAndRange(Me.peMaximum, 0, 10, UnitsManager.GetUnit(EngineeringUnits.Volts))
+        SetUnitAndRange(Me.peMinimum, 0, 10, UnitsManager.GetUnit(EngineeringUnits.Volts))
 
         Me.peCovIncrement.ProgrammerVisible = True
     End Sub

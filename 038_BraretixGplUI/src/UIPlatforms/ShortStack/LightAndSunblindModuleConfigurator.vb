@@ -108,7 +108,7 @@ Public Class LightAndSunblindModuleConfigurator
 
         ' A property type not listed here gets no editor.
         Select Case (prop.Type)
-            Case LightAndSunblindPropertyType.Analog
+            Case LightAndSunblindPropertyType.Numeric
 
                 'Add numeric unit property editor
                 Braretix.Gpl.UI.UIPlatforms.Common.ResourceConfiguratorManager.CreateNumericPropertyEditor(prop, oflpLightAndSunblindModule, Resource.ResourceManager.Project.MeasurementSystem)

@@ -38,13 +38,13 @@ Public Class LightOutputConfigurator
                 ' property gets no editor instead of failing on controls(0).
                 If controls.Length Then
                     Select Case itemProp.Type
-                        Case LightAndSunblindPropertyType.NumericValue
+                        Case LightAndSunblindPropertyType.Numeric
                             ResourceConfiguratorManager.CreateNumericPropertyEditor(itemProp, controls(0), Resource.ResourceManager.Project.MeasurementSystem)
-                        Case LightAndSunblindPropertyType.TextValue
+                        Case LightAndSunblindPropertyType.Text
                             ResourceConfiguratorManager.CreateTextPropertyEditor(itemProp, controls(0))
-                        Case LightAndSunblindPropertyType.EnumValue
+                        Case LightAndSunblindPropertyType.[Enum]
                             ResourceConfiguratorManager.CreateEnumPropertyEditor(itemProp, controls(0))
-                        Case LightAndSunblindPropertyType.BooleanValue
+                        Case LightAndSunblindPropertyType.[Boolean]
                             ResourceConfiguratorManager.CreateBooleanPropertyEditor(itemProp, controls(0))
                         ' Property types not listed here get no editor and are passed over without
                         ' error.

@@ -198,7 +198,7 @@ Partial Public Class LookupTableConfiguration
 #Region "Helper Methods"
 
     Private Sub InitializeScreen()
-        If Resource.SignalInterpretation.Value = InputSignalInterpretation.InputSignalPoint Then
+        If Resource.SignalInterpretation.Value = InputSignalInterpretation.MultiLevel Then
             Me.Text = "MultiLevel Configuration"
         Else
             Me.Text = "Custom Configuration"
@@ -291,7 +291,7 @@ Partial Public Class LookupTableConfiguration
             For j As Integer = 0 To 1
 
                 If m_LookupTableMode = LookupTableMode.NumericMode Then
-                    Dim oneEditor As New NumericPropertyEditor() With {.UnitsDisplayMode = UnitsDisplayMode.None, _
+                    Dim oneEditor As New NumericPropertyEditor() With {.UnitsDisplayMode = UnitsDisplayMode.Hidden, _
                                                                        .PropertyNameVisible = False, _
                                                                        .RangeVisible = False}
                     oneEditor.Margin = New Padding(3, 0, 3, 0)

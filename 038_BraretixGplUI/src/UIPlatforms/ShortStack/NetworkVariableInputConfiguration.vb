@@ -27,7 +27,7 @@ Public Class NetworkVariableInputConfiguration
         End If
 
         ' Matches the mode handling below, so the receive time starts editable only in None mode.
-        peCovPeriod.Enabled = DirectCast(Me.Resource, ShortStackNetworkVariableInputResource).Mode.Value = ShortStackNetworkVariableInputMode.None
+        peCovPeriod.Enabled = DirectCast(Me.Resource, ShortStackNetworkVariableInputResource).Mode.Value = ShortStackNetworkVariableInputMode.StandardNvi
     End Sub
 
     Protected Overrides Sub OnResourcePropertyChanged(ByVal sender As Object, ByVal e As Braretix.Gpl.Model.Configuration.ResourcePropertyChangedEventArgs)
@@ -36,12 +36,12 @@ Public Class NetworkVariableInputConfiguration
         If e.Property Is DirectCast(Me.Resource, ShortStackNetworkVariableInputResource).Mode Then
             Dim mode As ShortStackNetworkVariableInputMode = CType(e.Property.Value, ShortStackNetworkVariableInputMode)
             Select Case mode
-                Case ShortStackNetworkVariableInputMode.None
+                Case ShortStackNetworkVariableInputMode.StandardNvi
                     ogbDefaultOutput.Text = "Default Value"
                     peCovPeriod.Enabled = True
                 ' Both modes show "Initial Value" and lock the receive time; any other mode leaves
                 ' caption and field unchanged.
-                Case ShortStackNetworkVariableInputMode.read_at_startup, ShortStackNetworkVariableInputMode.[shared]
+                Case ShortStackNetworkVariableInputMode.StandardNci, ShortStackNetworkVariableInputMode.ApplicationSpecificNci
                     ogbDefaultOutput.Text = "Initial Value"
                     peCovPeriod.Enabled = False
             End Select

@@ -137,7 +137,7 @@ Partial Class RealTimeClockConfiguration
         Me.NumericPropertyEditor5.PropertyName = "Minute:"
         Me.NumericPropertyEditor5.Size = New System.Drawing.Size(232, 25)
         Me.NumericPropertyEditor5.TabIndex = 4
-        Me.NumericPropertyEditor5.UnitsDisplayMode = Braretix.Network.Win.UnitsDisplayMode.[On]
+        Me.NumericPropertyEditor5.UnitsDisplayMode = Braretix.Network.Win.UnitsDisplayMode.FullName
         '
         'NumericPropertyEditor2
         '
@@ -153,7 +153,7 @@ Partial Class RealTimeClockConfiguration
         Me.NumericPropertyEditor2.PropertyName = "Hour:"
         Me.NumericPropertyEditor2.Size = New System.Drawing.Size(232, 25)
         Me.NumericPropertyEditor2.TabIndex = 3
-        Me.NumericPropertyEditor2.UnitsDisplayMode = Braretix.Network.Win.UnitsDisplayMode.[On]
+        Me.NumericPropertyEditor2.UnitsDisplayMode = Braretix.Network.Win.UnitsDisplayMode.FullName
         '
         'EnumPropertyEditor5
         '
@@ -215,7 +215,7 @@ Partial Class RealTimeClockConfiguration
         Me.NumericPropertyEditor4.PropertyName = "Minute:"
         Me.NumericPropertyEditor4.Size = New System.Drawing.Size(229, 25)
         Me.NumericPropertyEditor4.TabIndex = 4
-        Me.NumericPropertyEditor4.UnitsDisplayMode = Braretix.Network.Win.UnitsDisplayMode.[On]
+        Me.NumericPropertyEditor4.UnitsDisplayMode = Braretix.Network.Win.UnitsDisplayMode.FullName
         '
         'NumericPropertyEditor1
         '
@@ -231,7 +231,7 @@ Partial Class RealTimeClockConfiguration
         Me.NumericPropertyEditor1.PropertyName = "Hour:"
         Me.NumericPropertyEditor1.Size = New System.Drawing.Size(229, 25)
         Me.NumericPropertyEditor1.TabIndex = 3
-        Me.NumericPropertyEditor1.UnitsDisplayMode = Braretix.Network.Win.UnitsDisplayMode.[On]
+        Me.NumericPropertyEditor1.UnitsDisplayMode = Braretix.Network.Win.UnitsDisplayMode.FullName
         '
         'EnumPropertyEditor4
         '
@@ -273,7 +273,7 @@ Partial Class RealTimeClockConfiguration
         'chkDstEnabled
         '
         Me.chkDstEnabled.AutoSize = True
-        CheckBoxlListItem1.ControlAction = Braretix.Win.CheckBoxControlAction.Enable
+        CheckBoxlListItem1.ControlAction = Braretix.Win.CheckBoxControlAction.EnabledWhenChecked
         CheckBoxlListItem1.ControlItem = Me.grpDstOptions
         Me.chkDstEnabled.ControlList.Add(CheckBoxlListItem1)
         Me.chkDstEnabled.ForeColor = System.Drawing.Color.Black

@@ -225,14 +225,14 @@ Namespace UIPlatforms.ShortStack
                 Return False
             End If
 
-            If TypeOf resource Is ShortStackHardwareInputResource AndAlso CType(resource, ShortStackHardwareInputResource).SignalInterpretation.Value = InputSignalInterpretation.None Then
+            If TypeOf resource Is ShortStackHardwareInputResource AndAlso CType(resource, ShortStackHardwareInputResource).SignalInterpretation.Value = InputSignalInterpretation.Disconnected Then
                 MessageBox.Show("Hardware input must be configured first.", ApplicationInformation.ApplicationName, MessageBoxButtons.OK, MessageBoxIcon.Warning)
                 DirectCast(application.UIPlatform, ShortStackUIPlatform).ShowResourceConfiguration(resource)
                 Return False
             End If
 
 
-            If TypeOf resource Is ShortStackHardwareOutputResource AndAlso CType(resource, ShortStackHardwareOutputResource).SignalType.Value = OutputSignalType.None Then
+            If TypeOf resource Is ShortStackHardwareOutputResource AndAlso CType(resource, ShortStackHardwareOutputResource).SignalType.Value = OutputSignalType.Unassigned Then
                 MessageBox.Show("Hardware output must be configured first.", ApplicationInformation.ApplicationName, MessageBoxButtons.OK, MessageBoxIcon.Warning)
                 DirectCast(application.UIPlatform, ShortStackUIPlatform).ShowResourceConfiguration(resource)
                 Return False

@@ -61,7 +61,7 @@ Public Class ShortStackDisplayableResourceGroup
 
     ' While a batch update runs or the sort mode is Default, every pair compares equal, so this
     ' comparer imposes no order.
-    If TreeManager.InBatchUpdate OrElse sortMode = DisplayableResourceSortMode.Default Then
+    If TreeManager.InBatchUpdate OrElse sortMode = DisplayableResourceSortMode.None Then
       Return 0
     End If
 

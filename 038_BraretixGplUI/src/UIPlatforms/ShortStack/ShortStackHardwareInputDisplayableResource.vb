@@ -42,13 +42,13 @@ Namespace UIPlatforms.ShortStack
             Dim allowedTypeNames As New List(Of String)()
             Dim possibleTypeNames As New List(Of String)()
             Select Case resource.SignalInterpretation.Value
-                Case InputSignalInterpretation.Binary
+                Case InputSignalInterpretation.Digital
                     allowedTypeNames.AddRange(New String() {"SNVT_switch"})
                     possibleTypeNames.AddRange(New String() {"SNVT_switch", "SNVT_count_inc", "SNVT_count_inc_f"})
-                Case InputSignalInterpretation.EnthalpyBasic
+                Case InputSignalInterpretation.SetpointOffset
                     allowedTypeNames.AddRange(New String() {"SNVT_temp_diff_p"})
                     possibleTypeNames.AddRange(New String() {"SNVT_temp_diff_p", "SNVT_count_inc", "SNVT_count_inc_f"})
-                Case InputSignalInterpretation.Temperature
+                Case InputSignalInterpretation.Thermistor
                     allowedTypeNames.AddRange(New String() {"SNVT_temp_p", "SNVT_temp_f"})
                     possibleTypeNames.AddRange(New String() {"SNVT_temp_p", "SNVT_temp_f", "SNVT_count_inc", "SNVT_count_inc_f"})
                 Case Else
@@ -82,7 +82,7 @@ Namespace UIPlatforms.ShortStack
                 If form.ShowDialog() = DialogResult.OK Then
                     DirectCast(DirectCast(TreeManager, DisplayableResourceManager).Application.UIPlatform, ShortStackUIPlatform).ChangeNetworkVariableType(resource, New TypeFormatInfo(form.SelectedTypeName))
                     ' Binary inputs also get a BooleanFormat after their type changes.
-                    If resource.SignalInterpretation.Value = InputSignalInterpretation.Binary Then
+                    If resource.SignalInterpretation.Value = InputSignalInterpretation.Digital Then
                         Me.Resource.ResourceFormat = New Model.Shapes.Blocks.BooleanFormat
                     End If
                 End If

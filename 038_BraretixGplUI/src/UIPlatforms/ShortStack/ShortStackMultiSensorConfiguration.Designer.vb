@@ -106,7 +106,7 @@ Partial Class ShortStackMultiSensorConfiguration
         Me.NumericPropertyEditor3.Size = New System.Drawing.Size(392, 23)
         Me.NumericPropertyEditor3.TabIndex = 11
         Me.NumericPropertyEditor3.UnitsChangeable = False
-        Me.NumericPropertyEditor3.UnitsDisplayMode = Braretix.Network.Win.UnitsDisplayMode.CustomUnits
+        Me.NumericPropertyEditor3.UnitsDisplayMode = Braretix.Network.Win.UnitsDisplayMode.ShortName
         '
         'npeLuxOffset
         '

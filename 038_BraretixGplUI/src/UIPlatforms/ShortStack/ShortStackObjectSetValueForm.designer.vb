@@ -33,7 +33,7 @@ Partial Class ShortStackObjectSetValueForm
     '
     'bpeManual
     '
-    Me.bpeManual.EditingStyle = Braretix.Network.Win.BooleanEditingStyle.Switch
+    Me.bpeManual.EditingStyle = Braretix.Network.Win.BooleanEditingStyle.CheckBox
     Me.bpeManual.Location = New System.Drawing.Point(3, 3)
     Me.bpeManual.Name = "bpeManual"
     Me.bpeManual.ObjectQuery = "ValueMode"

@@ -123,11 +123,11 @@ Partial Public Class ShortStackObjectSetValueForm
     Dim editor As PropertyEditor = Nothing
 
     Select Case modifiableValue.ValueType
-      Case ModifiableValueType.Integer
+      Case ModifiableValueType.Numeric
         ' Integer objects are limited to -128..127. Real objects take the full Single range.
         editor = EditorGenerator.GenerateEditorFromFormat(Application.ProjectManager.Project, Resource.ResourceFormat, -128, 127)
         editor.ObjectQuery = NameOf(ShortStackObjectSetValueParameters.NumericValue)
-      Case ModifiableValueType.Real
+      Case ModifiableValueType.Numeric
         editor = EditorGenerator.GenerateEditorFromFormat(Application.ProjectManager.Project, Resource.ResourceFormat, Single.MinValue, Single.MaxValue)
         editor.ObjectQuery = NameOf(ShortStackObjectSetValueParameters.NumericValue)
       Case ModifiableValueType.Boolean
@@ -188,7 +188,7 @@ Partial Public Class ShortStackObjectSetValueForm
         m_Parameters.BooleanValue.Value = CInt(modifiableValue.Read(True))
         m_Parameters.BooleanValue.Save()
 
-      Case ModifiableValueType.Integer, ModifiableValueType.Real
+      Case ModifiableValueType.Numeric, ModifiableValueType.Numeric
         m_Parameters.NumericValue.Value = CSng(modifiableValue.Read(True))
         m_Parameters.NumericValue.Save()
 
@@ -228,7 +228,7 @@ Partial Public Class ShortStackObjectSetValueForm
         ' also rewrites the current value.
         networkVariable.Write(m_Parameters.BooleanValue.Value, m_Parameters.ValueMode.Value)
 
-      Case ModifiableValueType.Integer, ModifiableValueType.Real
+      Case ModifiableValueType.Numeric, ModifiableValueType.Numeric
         If forcingValue OrElse m_Parameters.NumericValue.HasChanged OrElse m_Parameters.ValueMode.HasChanged Then
           networkVariable.Write(m_Parameters.NumericValue.Value, m_Parameters.ValueMode.Value)
         End If

@@ -106,7 +106,7 @@ Partial Public Class ShortStackResourceConfigurationManager
             Next
 
             Dim shortStackDeviceExtensionInfoManager As New ShortStackDeviceExtensionInfoManager(DirectCast(Me.Application.DevicePlatform, ShortStackPlatform))
-            Dim modules As List(Of DeviceExtensionInfo) = shortStackDeviceExtensionInfoManager.GetDeviceExtensionInfo(DeviceExtensionType.LightingAndSunblind)
+            Dim modules As List(Of DeviceExtensionInfo) = shortStackDeviceExtensionInfoManager.GetDeviceExtensionInfo(DeviceExtensionType.LightAndSunblind)
             For Each mod1 As DeviceExtensionInfo In modules
                 ' Only modules reported as available get a resource; the others are skipped.
                 If (mod1.IsDeviceAvailable) Then

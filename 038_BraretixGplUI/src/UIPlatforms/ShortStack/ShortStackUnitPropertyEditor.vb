@@ -43,7 +43,7 @@ Partial Public Class ShortStackUnitPropertyEditor
             m_EditingControlWidth = value
             ' Print mode uses an auto-sized label, so the width only forces a rebuild when a combo
             ' is shown.
-            If DisplayMode = PropertyEditorDisplayMode.Editor OrElse DisplayMode = PropertyEditorDisplayMode.View Then
+            If DisplayMode = PropertyEditorDisplayMode.Standard OrElse DisplayMode = PropertyEditorDisplayMode.Readonly Then
                 BuildControl()
             End If
         End Set
@@ -194,9 +194,9 @@ Partial Public Class ShortStackUnitPropertyEditor
 
         'we (re)create the controls depending on the display mode
         Select Case DisplayMode
-            Case PropertyEditorDisplayMode.Editor, PropertyEditorDisplayMode.View
+            Case PropertyEditorDisplayMode.Standard, PropertyEditorDisplayMode.Readonly
                 Me.BuildUltraComboEditor()
-            Case PropertyEditorDisplayMode.Print
+            Case PropertyEditorDisplayMode.Label
                 Me.BuildLabel()
         End Select
 
@@ -211,7 +211,7 @@ Partial Public Class ShortStackUnitPropertyEditor
         m_UltraComboEditor.Anchor = System.Windows.Forms.AnchorStyles.Left Or System.Windows.Forms.AnchorStyles.Top
 
         'Set the readonly status
-        m_UltraComboEditor.ReadOnly = (Me.DisplayMode = PropertyEditorDisplayMode.View)
+        m_UltraComboEditor.ReadOnly = (Me.DisplayMode = PropertyEditorDisplayMode.Readonly)
         m_UltraComboEditor.TabIndex = 1
 
         'Set the back color depending on the state
@@ -293,7 +293,7 @@ Partial Public Class ShortStackUnitPropertyEditor
                     UnitGroupTreeNode.Nodes.Add(UnitTreeNode)
 
                     'Display the name or the short name according to the preferences
-                    If m_UnitsDisplayMode = UnitNameModeDisplay.Name Then
+                    If m_UnitsDisplayMode = UnitNameModeDisplay.FullName Then
                         UnitTreeNode.Text = CType(UnitTreeNode.Tag, Unit).Name
 
                     ElseIf m_UnitsDisplayMode = UnitNameModeDisplay.ShortName Then
@@ -367,14 +367,14 @@ Partial Public Class ShortStackUnitPropertyEditor
         End If
 
         Select Case DisplayMode
-            Case PropertyEditorDisplayMode.Editor, PropertyEditorDisplayMode.View
+            Case PropertyEditorDisplayMode.Standard, PropertyEditorDisplayMode.Readonly
                 ' Read-only is recomputed on every load, so a bound property that becomes
                 ' read-only also locks the editor.
-                m_UltraComboEditor.ReadOnly = (BoundProperty.IsReadOnly OrElse DisplayMode = PropertyEditorDisplayMode.View)
+                m_UltraComboEditor.ReadOnly = (BoundProperty.IsReadOnly OrElse DisplayMode = PropertyEditorDisplayMode.Readonly)
                 ' Assigning through the property also refreshes the combo text.
                 SelectedUnit = UnitsManager.GetUnit(CType(BoundProperty.Value, EngineeringUnits))
                 m_UnitTreeView.ResetScrollable()
-            Case PropertyEditorDisplayMode.Print
+            Case PropertyEditorDisplayMode.Label
                 m_Label.Text = UnitsManager.GetUnit(CType(BoundProperty.Value, EngineeringUnits)).ToString
         End Select
 
@@ -388,7 +388,7 @@ Partial Public Class ShortStackUnitPropertyEditor
 
         Try
             Select Case DisplayMode
-                Case PropertyEditorDisplayMode.Editor, PropertyEditorDisplayMode.View
+                Case PropertyEditorDisplayMode.Standard, PropertyEditorDisplayMode.Readonly
                     ' A custom error set elsewhere is kept. Only the built-in error is cleared
                     ' before writing.
                     If String.IsNullOrEmpty(CustomError) Then
@@ -398,7 +398,7 @@ Partial Public Class ShortStackUnitPropertyEditor
                     ' combo instead of propagating.
                     BoundProperty.Value = m_SelectedUnit.Id
                 ' The print view is read-only, so nothing is written back.
-                Case PropertyEditorDisplayMode.Print
+                Case PropertyEditorDisplayMode.Label
             End Select
         Catch ex As Exception
             SetErrorMessage(m_UltraComboEditor, ex.Message)
@@ -428,7 +428,7 @@ Partial Public Class ShortStackUnitPropertyEditor
         For Each childNode In parentNode.Nodes
             If TypeOf (childNode.Tag) Is Unit Then
                 'Display the name or the short name according to the preferences
-                If m_UnitsDisplayMode = UnitNameModeDisplay.Name Then
+                If m_UnitsDisplayMode = UnitNameModeDisplay.FullName Then
                     childNode.Text = CType(childNode.Tag, Unit).Name
 
                 ElseIf m_UnitsDisplayMode = UnitNameModeDisplay.ShortName Then
@@ -440,7 +440,7 @@ Partial Public Class ShortStackUnitPropertyEditor
     End Sub
 
     Private Sub UpdateTextEditorName()
-        If UnitsDisplayMode = UnitNameModeDisplay.Name Then
+        If UnitsDisplayMode = UnitNameModeDisplay.FullName Then
             ' The combo holds no items or value, so the selected unit is shown through NullText.
             ' This requires the combo to exist, which holds only in Editor and View modes.
             m_UltraComboEditor.NullText = m_SelectedUnit.Name
@@ -454,7 +454,7 @@ Partial Public Class ShortStackUnitPropertyEditor
     ''' Returns Nothing when the control for the current mode has not been built.
     ''' </summary>
     Public Overrides Function GetActiveControl() As System.Windows.Forms.Control
-        If DisplayMode = PropertyEditorDisplayMode.Editor OrElse DisplayMode = PropertyEditorDisplayMode.View Then
+        If DisplayMode = PropertyEditorDisplayMode.Standard OrElse DisplayMode = PropertyEditorDisplayMode.Readonly Then
             Return m_UltraComboEditor
         Else
             Return m_Label

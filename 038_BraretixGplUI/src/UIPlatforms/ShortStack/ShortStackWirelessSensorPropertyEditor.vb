@@ -37,7 +37,7 @@ Public Class ShortStackWirelessSensorPropertyEditor
             m_EditingControlWidth = value
             ' Only the editable modes size a combo, so only they need a rebuild. Rebuilding
             ' disposes and recreates every child control.
-            If Me.DisplayMode = PropertyEditorDisplayMode.Programmer OrElse Me.DisplayMode = PropertyEditorDisplayMode.Commissioning Then
+            If Me.DisplayMode = PropertyEditorDisplayMode.Standard OrElse Me.DisplayMode = PropertyEditorDisplayMode.Readonly Then
                 BuildControl()
             End If
         End Set
@@ -191,9 +191,9 @@ Public Class ShortStackWirelessSensorPropertyEditor
         m_SensorTreeView = Nothing
 
         Select Case DisplayMode
-            Case PropertyEditorDisplayMode.Commissioning, PropertyEditorDisplayMode.Programmer
+            Case PropertyEditorDisplayMode.Readonly, PropertyEditorDisplayMode.Standard
                 BuildUltraComboEditor()
-            Case PropertyEditorDisplayMode.Operational
+            Case PropertyEditorDisplayMode.Label
                 BuildLabel()
         End Select
 
@@ -205,7 +205,7 @@ Public Class ShortStackWirelessSensorPropertyEditor
         m_UltraComboEditor.Site = Me.Site
         m_UltraComboEditor.Anchor = AnchorStyles.Left Or AnchorStyles.Top
         ' LoadPropertyValue also makes this read-only when the bound property is read-only.
-        m_UltraComboEditor.ReadOnly = DisplayMode = PropertyEditorDisplayMode.Commissioning
+        m_UltraComboEditor.ReadOnly = DisplayMode = PropertyEditorDisplayMode.Readonly
         m_UltraComboEditor.TabIndex = 1
         m_UltraComboEditor.Appearance.BackColor = Color.White
         m_UltraComboEditor.DropDownStyle = Infragistics.Win.DropDownStyle.DropDown
@@ -326,10 +326,10 @@ Public Class ShortStackWirelessSensorPropertyEditor
             End If
 
             Select Case DisplayMode
-                Case PropertyEditorDisplayMode.Programmer, PropertyEditorDisplayMode.Commissioning
+                Case PropertyEditorDisplayMode.Standard, PropertyEditorDisplayMode.Readonly
                     ' This is re-evaluated on every load because the bound property's read-only
                     ' state can change.
-                    m_UltraComboEditor.ReadOnly = BoundProperty.IsReadOnly OrElse DisplayMode = PropertyEditorDisplayMode.Commissioning
+                    m_UltraComboEditor.ReadOnly = BoundProperty.IsReadOnly OrElse DisplayMode = PropertyEditorDisplayMode.Readonly
 
                     If String.IsNullOrEmpty(Me.CustomError) Then
                         Me.ClearErrorMessage(Me.m_UltraComboEditor)
@@ -349,7 +349,7 @@ Public Class ShortStackWirelessSensorPropertyEditor
 
                     m_SensorTreeView.ResetScrollable()
 
-                Case PropertyEditorDisplayMode.Operational
+                Case PropertyEditorDisplayMode.Label
                     Dim lSensor As Model.Configuration.Common.EnOceanDeviceInfo = Configuration.Common.EnOceanDeviceProfileManager.GetDeviceInfo(BoundProperty.Value)
                     If lSensor IsNot Nothing Then
                         m_Label.Text = lSensor.Name
@@ -372,7 +372,7 @@ Public Class ShortStackWirelessSensorPropertyEditor
         If BoundProperty IsNot Nothing Then
             Try
                 Select Case DisplayMode
-                    Case PropertyEditorDisplayMode.Programmer, PropertyEditorDisplayMode.Commissioning
+                    Case PropertyEditorDisplayMode.Standard, PropertyEditorDisplayMode.Readonly
                         If String.IsNullOrEmpty(Me.CustomError) Then
                             Me.ClearErrorMessage(Me.m_UltraComboEditor)
                         End If
@@ -385,7 +385,7 @@ Public Class ShortStackWirelessSensorPropertyEditor
                             End If
                         End If
 
-                    Case PropertyEditorDisplayMode.Operational
+                    Case PropertyEditorDisplayMode.Label
 
                 End Select
             Catch ex As Exception
@@ -410,7 +410,7 @@ Public Class ShortStackWirelessSensorPropertyEditor
     End Sub
 
     Public Overrides Function GetActiveControl() As Control
-        If DisplayMode = PropertyEditorDisplayMode.Programmer OrElse DisplayMode = PropertyEditorDisplayMode.Commissioning Then
+        If DisplayMode = PropertyEditorDisplayMode.Standard OrElse DisplayMode = PropertyEditorDisplayMode.Readonly Then
             Return m_UltraComboEditor
         Else
             Return m_Label

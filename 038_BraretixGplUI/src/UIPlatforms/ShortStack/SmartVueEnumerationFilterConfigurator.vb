@@ -122,7 +122,7 @@ Public Class SmartVueEnumerationFilterConfigurator
 			If Not sRegister.IsDefaultRegister AndAlso sRegister.IsVisibleToUser AndAlso TypeOf sRegister Is SmartVueValidityBitRegister Then
 				Dim sSmartVueCustomEnumItem As New CustomEnumItem(sRegister)
 
-				sSmartVueCustomEnumItem.DisplayMode = CustomEnumDisplayMode.IncludeNameAndType
+				sSmartVueCustomEnumItem.DisplayMode = CustomEnumDisplayMode.CustomName
 
 				editor.CustomEnumItems.Add(sSmartVueCustomEnumItem)
 			End If

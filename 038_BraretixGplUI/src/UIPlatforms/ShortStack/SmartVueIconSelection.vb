@@ -132,7 +132,7 @@ Public Class SmartVueIconSelection
                     values.Add(New Braretix.Network.Win.CustomEnumItem(register))
                     ' This sets the display mode of the item just added, which is always the last
                     ' one in the list.
-                    values(values.Count - 1).DisplayMode = Braretix.Network.Win.CustomEnumDisplayMode.ValueTextDisplayOnly
+                    values(values.Count - 1).DisplayMode = Braretix.Network.Win.CustomEnumDisplayMode.CustomName
                 End If
             End If
         Next

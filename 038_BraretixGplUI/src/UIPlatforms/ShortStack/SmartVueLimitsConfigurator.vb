@@ -160,7 +160,7 @@ Public Class SmartVueLimitsConfigurator
         editor.CustomEnumItems.Clear()
         For Each register As SmartVueRegister In Scene.SceneManager.GetAllRegisters()
             If Not register.IsDefaultRegister AndAlso register.IsVisibleToUser AndAlso TypeOf register Is SmartVueValueRegister Then
-                Dim item As New Network.Win.CustomEnumItem(register) With {.DisplayMode = Network.Win.CustomEnumDisplayMode.ValueAndName}
+                Dim item As New Network.Win.CustomEnumItem(register) With {.DisplayMode = Network.Win.CustomEnumDisplayMode.CustomName}
                 editor.CustomEnumItems.Add(item)
             End If
         Next

@@ -57,7 +57,7 @@ Public Class SmartVueLonworksObjectPropertyEditor
         m_LinkButton = New Button()
         m_LinkButton.Size = New Size(22, 22)
         m_LinkButton.Image = CustomizablePropertyManager.GetPropertyValue(Of Image)(GetType(SmartVueLonworksObjectPropertyEditor), "LinkTo")
-        m_LinkButton.Enabled = (Me.DisplayMode = Braretix.Network.Win.PropertyEditorDisplayMode.Editable)
+        m_LinkButton.Enabled = (Me.DisplayMode = Braretix.Network.Win.PropertyEditorDisplayMode.Standard)
         m_BreakButton = New Button()
         m_BreakButton.Size = New Size(22, 22)
         m_BreakButton.Image = CustomizablePropertyManager.GetPropertyValue(Of Image)(GetType(SmartVueLonworksObjectPropertyEditor), "BreakLink")

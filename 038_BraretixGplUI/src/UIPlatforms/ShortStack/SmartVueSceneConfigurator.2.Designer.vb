@@ -279,7 +279,7 @@ Partial Public Class SmartVueSceneConfigurator
         Me.NumericPropertyEditor14.PropertyName = "Password:"
         Me.NumericPropertyEditor14.Size = New System.Drawing.Size(266, 25)
         Me.NumericPropertyEditor14.TabIndex = 1
-        Me.NumericPropertyEditor14.UnitsDisplayMode = Braretix.Network.Win.UnitsDisplayMode.Inline
+        Me.NumericPropertyEditor14.UnitsDisplayMode = Braretix.Network.Win.UnitsDisplayMode.ShortName
         Me.tpePasswordSceneText.AllowEmptyString = True
         Me.tpePasswordSceneText.AutoResizePropertyNameInContainer = True
         Me.tpePasswordSceneText.AutoSizePropertyName = False
@@ -320,7 +320,7 @@ Partial Public Class SmartVueSceneConfigurator
         Me.NumericPropertyEditor13.PropertyName = "Set value:"
         Me.NumericPropertyEditor13.Size = New System.Drawing.Size(266, 25)
         Me.NumericPropertyEditor13.TabIndex = 72
-        Me.NumericPropertyEditor13.UnitsDisplayMode = Braretix.Network.Win.UnitsDisplayMode.Inline
+        Me.NumericPropertyEditor13.UnitsDisplayMode = Braretix.Network.Win.UnitsDisplayMode.ShortName
         Me.epeChangeRegisterValueRegisters.AutoResizePropertyNameInContainer = True
         Me.epeChangeRegisterValueRegisters.AutoSizeEditingControl = False
         Me.epeChangeRegisterValueRegisters.AutoSizePropertyName = False
@@ -581,7 +581,7 @@ Partial Public Class SmartVueSceneConfigurator
         Me.tpeStringAvailability.AutoSizePropertyName = False
         Me.tpeStringAvailability.BindingSourceIndicatorPosition = Braretix.Network.Win.PropertyEditorBindingSourceIndicatorPosition.Hidden
         Me.tpeStringAvailability.DesignEditingControlsLeftOffset = 88
-        Me.tpeStringAvailability.DisplayMode = Braretix.Network.Win.PropertyEditorDisplayMode.Popup
+        Me.tpeStringAvailability.DisplayMode = Braretix.Network.Win.PropertyEditorDisplayMode.Standard
         Me.tpeStringAvailability.EditingControlWidth = 148
         Me.tpeStringAvailability.EditionBackColor = System.Drawing.Color.Empty
         Me.tpeStringAvailability.EditionForeColor = System.Drawing.Color.Empty

@@ -118,7 +118,7 @@ Partial Class SmartVueSceneConfigurator
         tpeValueAvailability.AutoSizePropertyName = False
         tpeValueAvailability.BindingSourceIndicatorPosition = Braretix.Network.Win.PropertyEditorBindingSourceIndicatorPosition.Left
         tpeValueAvailability.DesignEditingControlsLeftOffset = 88
-        tpeValueAvailability.DisplayMode = Braretix.Network.Win.PropertyEditorDisplayMode.Expression
+        tpeValueAvailability.DisplayMode = Braretix.Network.Win.PropertyEditorDisplayMode.Standard
         tpeValueAvailability.EditingControlWidth = 148
         tpeValueAvailability.EditionBackColor = System.Drawing.Color.Empty
         tpeValueAvailability.EditionForeColor = System.Drawing.Color.Empty
@@ -432,7 +432,7 @@ Partial Class SmartVueSceneConfigurator
         tpeIconAvailability.AutoSizePropertyName = False
         tpeIconAvailability.BindingSourceIndicatorPosition = Braretix.Network.Win.PropertyEditorBindingSourceIndicatorPosition.Left
         tpeIconAvailability.DesignEditingControlsLeftOffset = 88
-        tpeIconAvailability.DisplayMode = Braretix.Network.Win.PropertyEditorDisplayMode.Expression
+        tpeIconAvailability.DisplayMode = Braretix.Network.Win.PropertyEditorDisplayMode.Standard
         tpeIconAvailability.EditingControlWidth = 148
         tpeIconAvailability.EditionBackColor = System.Drawing.Color.Empty
         tpeIconAvailability.EditionForeColor = System.Drawing.Color.Empty
@@ -739,7 +739,7 @@ Partial Class SmartVueSceneConfigurator
         epeEditDateTimeRegisters.AutoSizePropertyName = False
         epeEditDateTimeRegisters.BindingSourceIndicatorPosition = Braretix.Network.Win.PropertyEditorBindingSourceIndicatorPosition.Left
         epeEditDateTimeRegisters.DesignEditingControlsLeftOffset = 88
-        epeEditDateTimeRegisters.DisplayMode = Braretix.Network.Win.PropertyEditorDisplayMode.Constant
+        epeEditDateTimeRegisters.DisplayMode = Braretix.Network.Win.PropertyEditorDisplayMode.Readonly
         epeEditDateTimeRegisters.EditingControlWidth = 175
         epeEditDateTimeRegisters.EditionBackColor = System.Drawing.Color.Empty
         epeEditDateTimeRegisters.EditionForeColor = System.Drawing.Color.Empty

@@ -701,7 +701,7 @@ Partial Class SmartVueSceneConfigurator
         Me.npeDefault.RangeVisible = False
         Me.npeDefault.Size = New System.Drawing.Size(280, 25)
         Me.npeDefault.TabIndex = 49
-        Me.npeDefault.UnitsDisplayMode = Braretix.Network.Win.UnitsDisplayMode.WrittenNameNextToValue
+        Me.npeDefault.UnitsDisplayMode = Braretix.Network.Win.UnitsDisplayMode.FullName
         '
         'utabEnumerations
         '
@@ -739,7 +739,7 @@ Partial Class SmartVueSceneConfigurator
         Me.npeStartBase.PropertyName = "Start value:"
         Me.npeStartBase.Size = New System.Drawing.Size(280, 25)
         Me.npeStartBase.TabIndex = 54
-        Me.npeStartBase.UnitsDisplayMode = Braretix.Network.Win.UnitsDisplayMode.WrittenNameNextToValue
+        Me.npeStartBase.UnitsDisplayMode = Braretix.Network.Win.UnitsDisplayMode.FullName
         '
         'dgvEnumMembers
         '

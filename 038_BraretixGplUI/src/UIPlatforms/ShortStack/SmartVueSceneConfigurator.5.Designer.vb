@@ -125,7 +125,7 @@ Partial Class SmartVueSceneConfigurator
         Me.npeIconStartBase.PropertyName = "Start value:"
         Me.npeIconStartBase.Size = New System.Drawing.Size(280, 28)
         Me.npeIconStartBase.TabIndex = 64
-        Me.npeIconStartBase.UnitsDisplayMode = Braretix.Network.Win.UnitsDisplayMode.BothWithPriorityOnCustomUnits
+        Me.npeIconStartBase.UnitsDisplayMode = Braretix.Network.Win.UnitsDisplayMode.FullName
         '
         'dgvIconMembers
         '
@@ -226,14 +226,14 @@ Partial Class SmartVueSceneConfigurator
         Me.NumericPropertyEditor16.RangeVisible = False
         Me.NumericPropertyEditor16.Size = New System.Drawing.Size(280, 25)
         Me.NumericPropertyEditor16.TabIndex = 56
-        Me.NumericPropertyEditor16.UnitsDisplayMode = Braretix.Network.Win.UnitsDisplayMode.BothWithPriorityOnCustomUnits
+        Me.NumericPropertyEditor16.UnitsDisplayMode = Braretix.Network.Win.UnitsDisplayMode.FullName
         '
         'bpeDisplay
         '
         Me.bpeDisplay.AutoResizePropertyNameInContainer = True
         Me.bpeDisplay.BindingSourceIndicatorPosition = Braretix.Network.Win.PropertyEditorBindingSourceIndicatorPosition.Left
         Me.bpeDisplay.BitMask = 0L
-        Me.bpeDisplay.EditingStyle = Braretix.Network.Win.BooleanEditingStyle.UpDown
+        Me.bpeDisplay.EditingStyle = Braretix.Network.Win.BooleanEditingStyle.ComboBox
         Me.bpeDisplay.EditionBackColor = System.Drawing.Color.Empty
         Me.bpeDisplay.EditionForeColor = System.Drawing.Color.Empty
         Me.bpeDisplay.Location = New System.Drawing.Point(14, 26)
@@ -367,7 +367,7 @@ Partial Class SmartVueSceneConfigurator
         '
         Me.npeModuleMacAddress.AutoResizePropertyNameInContainer = True
         Me.npeModuleMacAddress.BindingSourceIndicatorPosition = Braretix.Network.Win.PropertyEditorBindingSourceIndicatorPosition.Left
-        Me.npeModuleMacAddress.DisplayMode = Braretix.Network.Win.PropertyEditorDisplayMode.UpDown
+        Me.npeModuleMacAddress.DisplayMode = Braretix.Network.Win.PropertyEditorDisplayMode.Standard
         Me.npeModuleMacAddress.EditionBackColor = System.Drawing.Color.Empty
         Me.npeModuleMacAddress.EditionForeColor = System.Drawing.Color.Empty
         Me.npeModuleMacAddress.Location = New System.Drawing.Point(14, 55)
@@ -379,7 +379,7 @@ Partial Class SmartVueSceneConfigurator
         Me.npeModuleMacAddress.RangeVisible = False
         Me.npeModuleMacAddress.Size = New System.Drawing.Size(280, 25)
         Me.npeModuleMacAddress.TabIndex = 50
-        Me.npeModuleMacAddress.UnitsDisplayMode = Braretix.Network.Win.UnitsDisplayMode.BothWithPriorityOnCustomUnits
+        Me.npeModuleMacAddress.UnitsDisplayMode = Braretix.Network.Win.UnitsDisplayMode.FullName
         '
         'utabGeneralOptions
         '

@@ -95,21 +95,21 @@ Namespace UIPlatforms.ShortStack
                 ' DefaultRegisters(0), (1) and (2) are paired with space temp, humidity and CO2
                 ' here and in the calibrate scenes; keep both places in step.
                 Dim currentSpaceTempDisplayRegister As CustomEnumItem = New CustomEnumItem(Me.m_SceneManager.DefaultRegisters(0))
-                currentSpaceTempDisplayRegister.DisplayMode = CustomEnumDisplayMode.DescriptionOnly
+                currentSpaceTempDisplayRegister.DisplayMode = CustomEnumDisplayMode.CustomName
                 epeSceneRegisters.CustomEnumItems.Add(currentSpaceTempDisplayRegister)
                 ogbSceneParameters.Text = "Display Space Temp Scene"
 
             ElseIf scene.SceneType = SmartVueSceneType.CurrentHumidity Then
 
                 Dim currentHumidityDisplayRegister As CustomEnumItem = New CustomEnumItem(Me.m_SceneManager.DefaultRegisters(1))
-                currentHumidityDisplayRegister.DisplayMode = CustomEnumDisplayMode.DescriptionOnly
+                currentHumidityDisplayRegister.DisplayMode = CustomEnumDisplayMode.CustomName
                 epeSceneRegisters.CustomEnumItems.Add(currentHumidityDisplayRegister)
                 ogbSceneParameters.Text = "Display Relative Humidity Scene"
 
             ElseIf scene.SceneType = SmartVueSceneType.CurrentCO2 Then
 
                 Dim currentCo2DisplayRegister As CustomEnumItem = New CustomEnumItem(Me.m_SceneManager.DefaultRegisters(2))
-                currentCo2DisplayRegister.DisplayMode = CustomEnumDisplayMode.DescriptionOnly
+                currentCo2DisplayRegister.DisplayMode = CustomEnumDisplayMode.CustomName
                 epeSceneRegisters.CustomEnumItems.Add(currentCo2DisplayRegister)
                 ogbSceneParameters.Text = "Display CO2 Scene"
 
@@ -123,7 +123,7 @@ Namespace UIPlatforms.ShortStack
 
             ' Only CheckProxyKey shows the object next to the value; every other scene type shows
             ' the value alone.
-            Me.epeSceneRegisters.DisplayMode = CType(IIf(scene.SceneType = SmartVueSceneType.CheckProxyKey, PropertyEditorDisplayMode.ObjectAndPropertyValue, PropertyEditorDisplayMode.PropertyValueOnly), PropertyEditorDisplayMode)
+            Me.epeSceneRegisters.DisplayMode = CType(IIf(scene.SceneType = SmartVueSceneType.CheckProxyKey, PropertyEditorDisplayMode.Readonly, PropertyEditorDisplayMode.Standard), PropertyEditorDisplayMode)
             Me.tpeSceneRegisters.ProgrammerVisible = False
             Me.bpeEditRealTime.ProgrammerVisible = False
             Me.lblEditRealTime.Visible = False
@@ -156,7 +156,7 @@ Namespace UIPlatforms.ShortStack
             If scene.SceneType = SmartVueSceneType.CalibrateSpaceTemp Then
 
                 Dim currentSpaceTempDisplayRegister As CustomEnumItem = New CustomEnumItem(Me.m_SceneManager.DefaultRegisters(0))
-                currentSpaceTempDisplayRegister.DisplayMode = CustomEnumDisplayMode.DescriptionOnly
+                currentSpaceTempDisplayRegister.DisplayMode = CustomEnumDisplayMode.CustomName
                 epeSceneRegisters.CustomEnumItems.Add(currentSpaceTempDisplayRegister)
 
                 ' The refresh happens only in the calibrate branches; other scene types get no
@@ -167,7 +167,7 @@ Namespace UIPlatforms.ShortStack
             ElseIf scene.SceneType = SmartVueSceneType.CalibrateHumidity Then
 
                 Dim currentHumidityDisplayRegister As CustomEnumItem = New CustomEnumItem(Me.m_SceneManager.DefaultRegisters(1))
-                currentHumidityDisplayRegister.DisplayMode = CustomEnumDisplayMode.DescriptionOnly
+                currentHumidityDisplayRegister.DisplayMode = CustomEnumDisplayMode.CustomName
                 epeSceneRegisters.CustomEnumItems.Add(currentHumidityDisplayRegister)
 
                 Me.epeSceneRegisters.RefreshValue()
@@ -176,15 +176,15 @@ Namespace UIPlatforms.ShortStack
             ElseIf scene.SceneType = SmartVueSceneType.CalibrateCO2 Then
 
                 Dim currentCo2DisplayRegister As CustomEnumItem = New CustomEnumItem(Me.m_SceneManager.DefaultRegisters(2))
-                currentCo2DisplayRegister.DisplayMode = CustomEnumDisplayMode.DescriptionOnly
+                currentCo2DisplayRegister.DisplayMode = CustomEnumDisplayMode.CustomName
                 epeSceneRegisters.CustomEnumItems.Add(currentCo2DisplayRegister)
 
                 Me.epeSceneRegisters.RefreshValue()
                 ogbSceneParameters.Text = "Calibrate CO2 Scene"
             End If
 
-            Me.epeSceneRegisters.DisplayMode = CType(IIf(scene.SceneType = SmartVueSceneType.CheckProxyKey, PropertyEditorDisplayMode.ObjectAndPropertyValue, PropertyEditorDisplayMode.PropertyValueOnly), PropertyEditorDisplayMode)
-            Me.epeEditedSceneRegisters.DisplayMode = CType(IIf(scene.SceneType = SmartVueSceneType.CheckProxyKey, PropertyEditorDisplayMode.ObjectAndPropertyValue, PropertyEditorDisplayMode.PropertyValueOnly), PropertyEditorDisplayMode)
+            Me.epeSceneRegisters.DisplayMode = CType(IIf(scene.SceneType = SmartVueSceneType.CheckProxyKey, PropertyEditorDisplayMode.Readonly, PropertyEditorDisplayMode.Standard), PropertyEditorDisplayMode)
+            Me.epeEditedSceneRegisters.DisplayMode = CType(IIf(scene.SceneType = SmartVueSceneType.CheckProxyKey, PropertyEditorDisplayMode.Readonly, PropertyEditorDisplayMode.Standard), PropertyEditorDisplayMode)
             ' The edited registers editor is shown only for DisplayAndEditScene; a plain edit
             ' scene uses the scene registers alone.
             Me.epeEditedSceneRegisters.ProgrammerVisible = (scene.SceneFunction.Value = SmartVueSceneFunction.DisplayAndEditScene)
@@ -312,12 +312,12 @@ Namespace UIPlatforms.ShortStack
             If scene.SceneType = SmartVueSceneType.WirelessCommissioning Then
 
                 Dim speedRegister As CustomEnumItem = New CustomEnumItem(Me.m_SceneManager.ConstantRegisters(1))
-                speedRegister.DisplayMode = CustomEnumDisplayMode.DescriptionOnly
+                speedRegister.DisplayMode = CustomEnumDisplayMode.CustomName
                 epeSelectValueRegisters.CustomEnumItems.Add(speedRegister)
                 Me.epeSelectValueRegisters.RefreshValue()
 
                 Dim bacnetDeviceIDRegister As CustomEnumItem = New CustomEnumItem(Me.m_SceneManager.ConstantRegisters(2))
-                bacnetDeviceIDRegister.DisplayMode = CustomEnumDisplayMode.DescriptionOnly
+                bacnetDeviceIDRegister.DisplayMode = CustomEnumDisplayMode.CustomName
                 epeValueEnumTextSection.CustomEnumItems.Add(bacnetDeviceIDRegister)
                 Me.epeValueEnumTextSection.RefreshValue()
 
@@ -333,13 +333,13 @@ Namespace UIPlatforms.ShortStack
             isHeaderHidden = scene.SceneType = SmartVueSceneType.WirelessCommissioning
             Me.opnlStringValueFilter.ProgrammerVisible = Not isHeaderHidden
 
-            Me.epeSelectValueRegisters.DisplayMode = CType(IIf(isHeaderHidden, PropertyEditorDisplayMode.PropertyValueOnly, PropertyEditorDisplayMode.ObjectAndPropertyValue), PropertyEditorDisplayMode)
+            Me.epeSelectValueRegisters.DisplayMode = CType(IIf(isHeaderHidden, PropertyEditorDisplayMode.Standard, PropertyEditorDisplayMode.Readonly), PropertyEditorDisplayMode)
             ' Blink and real-time edit options are hidden for wireless commissioning only.
             Me.bpeBlinkTextSelectValueEnum.Visible = scene.SceneType <> SmartVueSceneType.WirelessCommissioning
             Me.lblBlinkTextSelectValueEnum.Visible = scene.SceneType <> SmartVueSceneType.WirelessCommissioning
             Me.bpeEditRealTimeSelectValueEnum.Visible = scene.SceneType <> SmartVueSceneType.WirelessCommissioning
             Me.lblEditRealTimeSelectValueEnum.Visible = scene.SceneType <> SmartVueSceneType.WirelessCommissioning
-            Me.epeValueEnumTextSection.DisplayMode = CType(IIf(scene.SceneType = SmartVueSceneType.WirelessCommissioning, PropertyEditorDisplayMode.PropertyValueOnly, PropertyEditorDisplayMode.ObjectAndPropertyValue), PropertyEditorDisplayMode)
+            Me.epeValueEnumTextSection.DisplayMode = CType(IIf(scene.SceneType = SmartVueSceneType.WirelessCommissioning, PropertyEditorDisplayMode.Standard, PropertyEditorDisplayMode.Readonly), PropertyEditorDisplayMode)
 
         End Sub
 
@@ -354,7 +354,7 @@ Namespace UIPlatforms.ShortStack
             ' DefaultRegisters(9) is the only register added to the date/time list; refresh
             ' follows so it shows.
             Dim timeRegister As CustomEnumItem = New CustomEnumItem(Me.m_SceneManager.DefaultRegisters(9))
-            timeRegister.DisplayMode = CustomEnumDisplayMode.DescriptionOnly
+            timeRegister.DisplayMode = CustomEnumDisplayMode.CustomName
 
             epeEditDateTimeRegisters.CustomEnumItems.Add(timeRegister)
             Me.epeEditDateTimeRegisters.RefreshValue()
@@ -450,7 +450,7 @@ Namespace UIPlatforms.ShortStack
 
                 For Each enumeration In Me.m_SceneManager.Enumerations()
                     Dim customEnumItem As CustomEnumItem = New CustomEnumItem(enumeration)
-                    customEnumItem.DisplayMode = CustomEnumDisplayMode.DescriptionOnly
+                    customEnumItem.DisplayMode = CustomEnumDisplayMode.CustomName
                     epeEnum.CustomEnumItems.Add(customEnumItem)
                 Next
             End If

@@ -364,7 +364,7 @@ Partial Public Class SmartVueSceneConfigurator
 
         For Each condition In Me.m_SceneManager.Conditions
             Dim item = New CustomEnumItem(condition)
-            item.DisplayMode = CustomEnumDisplayMode.ValueAndIndexAndDescription
+            item.DisplayMode = CustomEnumDisplayMode.NumericValue
 
             editor.CustomEnumItems.Add(item)
         Next
@@ -392,7 +392,7 @@ Partial Public Class SmartVueSceneConfigurator
                     Continue For
                 End If
                 Dim item = New CustomEnumItem(register)
-                item.DisplayMode = CustomEnumDisplayMode.ValueAndIndexAndDescription
+                item.DisplayMode = CustomEnumDisplayMode.NumericValue
 
                 editor.CustomEnumItems.Add(item)
             End If
@@ -410,7 +410,7 @@ Partial Public Class SmartVueSceneConfigurator
 
             'Add scene level
             Dim item = New CustomEnumItem(Me.m_SceneManager.DefaultRegisters(9))
-            item.DisplayMode = CustomEnumDisplayMode.ValueAndIndexAndDescription
+            item.DisplayMode = CustomEnumDisplayMode.NumericValue
             editor.CustomEnumItems.Add(item)
 
             ' Date/time formats are offered only when the first selected tree node is tagged with

@@ -471,7 +471,7 @@ Partial Class SmartVueSceneConfigurator
         Me.tpeSceneLimit.AutoSizePropertyName = False
         Me.tpeSceneLimit.BindingSourceIndicatorPosition = Braretix.Network.Win.PropertyEditorBindingSourceIndicatorPosition.Center
         Me.tpeSceneLimit.DesignEditingControlsLeftOffset = 88
-        Me.tpeSceneLimit.DisplayMode = Braretix.Network.Win.PropertyEditorDisplayMode.Value
+        Me.tpeSceneLimit.DisplayMode = Braretix.Network.Win.PropertyEditorDisplayMode.Label
         Me.tpeSceneLimit.EditingControlWidth = 148
         Me.tpeSceneLimit.EditionBackColor = System.Drawing.Color.Empty
         Me.tpeSceneLimit.EditionForeColor = System.Drawing.Color.Empty
@@ -831,7 +831,7 @@ Partial Class SmartVueSceneConfigurator
         Me.tpeSceneRegisters.AutoSizePropertyName = False
         Me.tpeSceneRegisters.BindingSourceIndicatorPosition = Braretix.Network.Win.PropertyEditorBindingSourceIndicatorPosition.Center
         Me.tpeSceneRegisters.DesignEditingControlsLeftOffset = 88
-        Me.tpeSceneRegisters.DisplayMode = Braretix.Network.Win.PropertyEditorDisplayMode.ValueMemberName
+        Me.tpeSceneRegisters.DisplayMode = Braretix.Network.Win.PropertyEditorDisplayMode.Label
         Me.tpeSceneRegisters.EditionBackColor = System.Drawing.Color.Empty
         Me.tpeSceneRegisters.EditionForeColor = System.Drawing.Color.Empty
         Me.tpeSceneRegisters.InheritObject = False

@@ -48,7 +48,7 @@ Public Class SunblindOutputConfigurator
                         Braretix.Gpl.UI.UIPlatforms.Common.ResourceConfiguratorManager.CreateNumericPropertyEditor(property_info, parent(0), CType(Resource, Model.Configuration.ResourceUsageInfo).ResourceManager.Project.MeasurementSystem)
                     Case LightAndSunblindPropertyType.Text
                         Braretix.Gpl.UI.UIPlatforms.Common.ResourceConfiguratorManager.CreateTextPropertyEditor(property_info, parent(0))
-                    Case LightAndSunblindPropertyType.LookupList
+                    Case LightAndSunblindPropertyType.[Enum]
                         Braretix.Gpl.UI.UIPlatforms.Common.ResourceConfiguratorManager.CreateEnumPropertyEditor(property_info, parent(0))
                     Case LightAndSunblindPropertyType.Boolean
                         Braretix.Gpl.UI.UIPlatforms.Common.ResourceConfiguratorManager.CreateBooleanPropertyEditor(property_info, parent(0))

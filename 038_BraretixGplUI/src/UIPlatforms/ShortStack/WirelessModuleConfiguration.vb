@@ -223,7 +223,7 @@ Namespace UIPlatforms.ShortStack
             Select Case prop.Type
                 Case EnOceanDeviceInputPropertyType.Numeric
                     CreateNumericPropertyEditor(prop, gbSensorInformation)
-                Case EnOceanDeviceInputPropertyType.[String]
+                Case EnOceanDeviceInputPropertyType.Text
                     CreateTextPropertyEditor(prop, gbSensorInformation)
                 Case EnOceanDeviceInputPropertyType.[Enum]
                     CreateEnumPropertyEditor(prop, gbSensorInformation)
@@ -271,7 +271,7 @@ Namespace UIPlatforms.ShortStack
                         Case EnOceanDeviceInputPropertyType.Numeric
                             CreateNumericPropertyEditor(prop, gb)
 
-                        Case EnOceanDeviceInputPropertyType.[String]
+                        Case EnOceanDeviceInputPropertyType.Text
                             CreateTextPropertyEditor(prop, gb)
 
                         Case EnOceanDeviceInputPropertyType.[Enum]
@@ -458,7 +458,7 @@ Namespace UIPlatforms.ShortStack
             ' Without units the unit text is blank. With units, the profile's unit is fixed and
             ' cannot be changed.
             If prop.UnitId = CInt(EngineeringUnits.NoUnits) Then
-                numericPropertyEditor.UnitsDisplayMode = UnitsDisplayMode.BlankIfNoUnits
+                numericPropertyEditor.UnitsDisplayMode = UnitsDisplayMode.ShortName
             Else
                 numericPropertyEditor.UnitsChangeable = False
             End If
@@ -521,7 +521,7 @@ Namespace UIPlatforms.ShortStack
 
         Private Sub CreateBooleanPropertyEditor(prop As EnOceanDeviceInputPropertyInfo, parentContainer As Control)
             Dim booleanPropertyEditor As BooleanPropertyEditor = New BooleanPropertyEditor
-            booleanPropertyEditor.EditingStyle = BooleanEditingStyle.DropDownList
+            booleanPropertyEditor.EditingStyle = BooleanEditingStyle.ComboBox
             booleanPropertyEditor.Size = New Size(ScalingHelper.ScaleWidth(430), PropertyEditorHeight)
             If parentContainer.Controls.Count = 0 Then
                 booleanPropertyEditor.Location = New Point(PropertyEditorXPosition, 16)
@@ -569,7 +569,7 @@ Namespace UIPlatforms.ShortStack
                 ' system.
                 Dim baseUnit As Unit = UnitsManager.GetUnit(System.Enum.Parse(GetType(EngineeringUnits), propertyInfo.UnitId))
                 Dim unit As Unit
-                If CType(Resource, Braretix.Gpl.Model.Configuration.ResourceUsageInfo).ResourceManager.Project.MeasurementSystem = MeasurementSystem.SI Then
+                If CType(Resource, Braretix.Gpl.Model.Configuration.ResourceUsageInfo).ResourceManager.Project.MeasurementSystem = MeasurementSystem.Metric Then
                     unit = UnitsManager.GetUnit(System.Enum.Parse(GetType(EngineeringUnits), propertyInfo.UnitId)).Group.BaseSiUnit
                 Else
                     unit = UnitsManager.GetUnit(System.Enum.Parse(GetType(EngineeringUnits), propertyInfo.UnitId)).Group.BaseUsUnit

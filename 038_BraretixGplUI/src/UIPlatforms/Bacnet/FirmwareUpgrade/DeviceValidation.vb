@@ -111,7 +111,7 @@ Public Class DeviceValidation
     Public Sub ShowPage() Implements IWizardPage.ShowPage
         ' Nothing on this page unblocks these buttons. The page leaves only through GotoNext when
         ' the worker completes.
-        m_Wizard.BlockControlButtons(ControlButtons.Next Or ControlButtons.Previous Or ControlButtons.Exit)
+        m_Wizard.BlockControlButtons(ControlButtons.Next Or ControlButtons.Previous Or ControlButtons.Cancel)
         m_FirmwareFile = m_Wizard.GetData(Of UpgradeFirmwareWizardData)().FirmwareFile
         Me.FindForm.Update()
         BeginReadingDevices()
@@ -131,7 +131,7 @@ Public Class DeviceValidation
             m_Log.Trace("Starting {0} device validation...", m_UpdateInfo.DeviceName)
             m_Log.Trace("UpgradeStatus={0}", m_UpdateInfo.DeviceStatus.ToString())
             Try
-                If m_UpdateInfo.DeviceStatus = UpgradeStatus.Succeeded Then
+                If m_UpdateInfo.DeviceStatus = UpgradeStatus.Successful Then
                     m_UpdateInfo.AfterUpgradeVersion = GetNewDeviceVersion(m_UpdateInfo)
                     ' Any difference, higher or lower, marks the device failed. Version treats
                     ' "1.2" and "1.2.0" as unequal, because an unset build number is -1.

@@ -54,7 +54,7 @@ Public Class FileSelection
 
         ' Going back is always allowed, even with no file or an invalid one, and it does not save
         ' the force flag.
-        If direction = PageChangeDirection.Back Then
+        If direction = PageChangeDirection.Backward Then
             Return True
         End If
 
@@ -63,7 +63,7 @@ Public Class FileSelection
             ' was picked is caught here. A failed check also blocks Next.
             If ValidateFileSelection(txtFirmwareBinaryFile) = False Then
 
-                m_Wizard.BlockControlButtons(ControlButtons.NextButton)
+                m_Wizard.BlockControlButtons(ControlButtons.[Next])
                 Return False
             End If
 
@@ -115,13 +115,13 @@ Public Class FileSelection
             txtFirmwareBinaryFile.Text = m_Wizard.GetData(Of UpgradeFirmwareWizardData).FirmwareFile.FileInfo.FullName
 
             If ValidateFileSelection(txtFirmwareBinaryFile) = False Then
-                m_Wizard.BlockControlButtons(ControlButtons.NextButton)
+                m_Wizard.BlockControlButtons(ControlButtons.[Next])
             Else
                 m_Wizard.BlockControlButtons(ControlButtons.None)
             End If
         Else
 
-            m_Wizard.BlockControlButtons(ControlButtons.NextButton)
+            m_Wizard.BlockControlButtons(ControlButtons.[Next])
 
             lblModelStatus.Text = String.Empty
             lblCrcStatus.Text = String.Empty
@@ -155,7 +155,7 @@ Public Class FileSelection
             txtFirmwareBinaryFile.Focus()
 
             If ValidateFileSelection(txtFirmwareBinaryFile) = False Then
-                m_Wizard.BlockControlButtons(ControlButtons.NextButton)
+                m_Wizard.BlockControlButtons(ControlButtons.[Next])
             Else
                 m_Wizard.BlockControlButtons(ControlButtons.None)
             End If
@@ -172,7 +172,7 @@ Public Class FileSelection
             m_FirmwareFile = New FirmwareFile(textBox.Text)
             m_Wizard.GetData(Of UpgradeFirmwareWizardData).FirmwareFile = m_FirmwareFile
 
-            If m_FirmwareFile.FileStatus = FirmwareStatus.Ready Then
+            If m_FirmwareFile.FileStatus = FirmwareStatus.ValidFirmware Then
                 '*********************************************
                 'update UI
 

@@ -308,7 +308,7 @@ Public Class DeviceSelection
         Dim wizardData As UpgradeFirmwareWizardData
         Select Case direction
             ' Going back never validates. Every other direction checks the model rule first.
-            Case Braretix.Win.Wizard.PageChangeDirection.Previous
+            Case Braretix.Win.Wizard.PageChangeDirection.Backward
                 Return True
             Case Else
                 If Not ValidateDeviceSelection() Then
@@ -319,7 +319,7 @@ Public Class DeviceSelection
                     ' Only Next stores the selection. Any other direction reaches the end of the
                     ' function, which returns the Boolean default, False.
                     Select Case direction
-                        Case Braretix.Win.Wizard.PageChangeDirection.Next
+                        Case Braretix.Win.Wizard.PageChangeDirection.Forward
                             wizardData = m_Wizard.GetData(Of UpgradeFirmwareWizardData)()
                             If nweDevice.SelectedDevices Is Nothing OrElse nweDevice.SelectedDevices.Count = 0 Then
                                 MessageBox.Show("At least one device must be selected to download the firmware to multiple devices.", ApplicationInformation.ApplicationName, MessageBoxButtons.OK, MessageBoxIcon.Error)

@@ -127,7 +127,7 @@ Namespace UIPlatforms.ShortStack.FirmwareUpgrade
         End Function
 
         Public Sub ShowPage() Implements Braretix.Win.Wizard.IWizardPage.ShowPage
-            Me.m_Wizard.BlockControlButtons(ControlButtons.Canceling Or ControlButtons.Finishing)
+            Me.m_Wizard.BlockControlButtons(ControlButtons.Cancel Or ControlButtons.[Next])
 
             m_FirmwareFile = m_Wizard.GetData(Of UpgradeFirmwareWizardData).FirmwareFile
 

@@ -119,7 +119,7 @@ Public Class DeviceValidation
     ''' </summary>
     Public Sub ShowPage() Implements IWizardPage.ShowPage
         'disable back button
-        Me.Wizard.BlockControlButtons(ControlButtons.Back Or ControlButtons.Cancel Or ControlButtons.Finish Or ControlButtons.Help)
+        Me.Wizard.BlockControlButtons(ControlButtons.Previous Or ControlButtons.Cancel Or ControlButtons.[Next] Or ControlButtons.None)
 
         ' Get the firmware file from the wizard data
         m_FirmwareFile = Me.Wizard.GetData(Of UpgradeFirmwareWizardData).FirmwareFile

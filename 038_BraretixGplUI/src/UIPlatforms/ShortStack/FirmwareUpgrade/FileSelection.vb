@@ -100,7 +100,7 @@ Public Class FileSelection
 
         Try
             If Not ValidateFileSelection(Me.txtFirmwareBinaryFile) Then
-                m_Wizard.BlockControlButtons(ControlButtons.NextButton)
+                m_Wizard.BlockControlButtons(ControlButtons.[Next])
                 Return False
             End If
 
@@ -123,13 +123,13 @@ Public Class FileSelection
             Me.txtFirmwareBinaryFile.Text = m_Wizard.GetData(Of UpgradeFirmwareWizardData).FirmwareFile.FileInfo.FullName
 
             If Not ValidateFileSelection(Me.txtFirmwareBinaryFile) Then
-                m_Wizard.BlockControlButtons(ControlButtons.NextButton)
+                m_Wizard.BlockControlButtons(ControlButtons.[Next])
             Else
                 m_Wizard.BlockControlButtons(ControlButtons.None)
             End If
         Else
             ' If doesn't come from the history, block 'next' button
-            m_Wizard.BlockControlButtons(ControlButtons.NextButton)
+            m_Wizard.BlockControlButtons(ControlButtons.[Next])
 
             Me.lblModelStatus.Text = String.Empty
             Me.lblCrcStatus.Text = String.Empty
@@ -162,7 +162,7 @@ Public Class FileSelection
             Me.txtFirmwareBinaryFile.Focus()
 
             If Not ValidateFileSelection(Me.txtFirmwareBinaryFile) Then
-                m_Wizard.BlockControlButtons(ControlButtons.NextButton)
+                m_Wizard.BlockControlButtons(ControlButtons.[Next])
             Else
                 m_Wizard.BlockControlButtons(ControlButtons.None)
             End If
@@ -181,7 +181,7 @@ Public Class FileSelection
         Try
             m_FirmwareFile = New FirmwareFile(textBox.Text)
             m_Wizard.GetData(Of UpgradeFirmwareWizardData).FirmwareFile = m_FirmwareFile
-            If m_FirmwareFile.FileStatus = FirmwareStatus.Ok Then
+            If m_FirmwareFile.FileStatus = FirmwareStatus.ValidFirmware Then
                 Me.txtModelType.Text = m_FirmwareFile.ModelTemplate.ModelName
                 Me.txtFirmwareVersion.Text = m_FirmwareFile.Version.ToString()
                 Me.txtFirmwareSize.Text = String.Format("{0} bytes", m_FirmwareFile.FirmwareSize).ToString()

@@ -66,7 +66,7 @@ Namespace UIPlatforms.Bacnet.Configuration.ViewModel
 				Return False
 			Else
 				m_BinaryMode = enumerationEditable.EnumerationMode() = EnumerationMode.Binary
-				Return m_BinaryMode OrElse enumerationEditable.EnumerationMode() = EnumerationMode.Multistate
+				Return m_BinaryMode OrElse enumerationEditable.EnumerationMode() = EnumerationMode.MultiValue
 			End If
 
 		End Function
@@ -142,7 +142,7 @@ Namespace UIPlatforms.Bacnet.Configuration.ViewModel
 		Private Sub ConfigureEnumIDProperty(ByVal resourceViewModel As BacnetResourceViewModel, ByVal prop As ObjectProperty)
 			If TypeOf resourceViewModel Is IEnumerationEditable Then
 				Dim mode As EnumerationMode = CType(resourceViewModel, IEnumerationEditable).EnumerationMode()
-				If mode = EnumerationMode.Multistate OrElse mode = EnumerationMode.Binary Then
+				If mode = EnumerationMode.MultiValue OrElse mode = EnumerationMode.Binary Then
 					' Replication is suspended for the edit and resumed in Finally, also after an
 					' exception. The format is copied to the selection explicitly below.
 					Me.DynamicUIControl.TreeManager.SuspendMultipleSelectionReplicatePropertyChange()

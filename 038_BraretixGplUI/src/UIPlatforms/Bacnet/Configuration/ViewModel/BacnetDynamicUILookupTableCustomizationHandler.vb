@@ -35,8 +35,8 @@ Public Class BacnetDynamicUILookupTableCustomizationHandler
             If prop Is resource.SignalInterpretation Then
                 ' The interpretation is checked once, when the editor is customized.
                 Select Case resource.SignalInterpretation.Value
-                    Case InputSignalInterpretation.VDCtoBTNorm, _
-                         InputSignalInterpretation.VDCToCVDC
+                    Case InputSignalInterpretation.TransTable, _
+                         InputSignalInterpretation.TransTable
                         Return True
                 End Select
             End If
@@ -72,21 +72,21 @@ Public Class BacnetDynamicUILookupTableCustomizationHandler
             ' Input range and units follow the signal type. Other signal types leave the dialog's
             ' own range and units unchanged.
             Select Case resource.SignalType.Value
-                Case InputSignalType.AnalogResistive '0-350k ohm
+                Case InputSignalType.Resistance '0-350k ohm
 
                     dialog.InputMinValue = 0
                     dialog.InputMaxValue = 350000
                     dialog.InputUnits = UnitsManager.GetUnit(EngineeringUnits.OHMS)
 
-                Case InputSignalType.Analogue0_5V
+                Case InputSignalType.Voltage0To5Volts
                     dialog.InputMinValue = 0
                     dialog.InputMaxValue = 5
                     dialog.InputUnits = UnitsManager.GetUnit(EngineeringUnits.VOLTS)
-                Case InputSignalType.Analogue0_10V
+                Case InputSignalType.Voltage0To10Volts
                     dialog.InputMinValue = 0
                     dialog.InputMaxValue = 10
                     dialog.InputUnits = UnitsManager.GetUnit(EngineeringUnits.VOLTS)
-                Case InputSignalType.Analogue0_20mA
+                Case InputSignalType.Current0To20Milliamps
                     dialog.InputMinValue = 0
                     dialog.InputMaxValue = 20
                     dialog.InputUnits = UnitsManager.GetUnit(EngineeringUnits.MILLIAMPERES)
@@ -95,7 +95,7 @@ Public Class BacnetDynamicUILookupTableCustomizationHandler
 
             ' The interpretation is read when the button is clicked. VDCToCVDC gives state text
             ' entries, and every other value gives numeric entries.
-            If resource.SignalInterpretation.Value = InputSignalInterpretation.VDCToCVDC Then
+            If resource.SignalInterpretation.Value = InputSignalInterpretation.TransTable Then
                 dialog.LookupTableMode = LookupTableMode.StateTextMode
             Else
                 dialog.LookupTableMode = LookupTableMode.NumericMode

@@ -136,7 +136,7 @@ Namespace UIPlatforms.Bacnet.Configuration.ViewModel
                             Me.CustomizedEditorReference.Add(editor, bindingOwner)
 
                         Case prop Is bindingOwner.DevicePath
-                            editor.DisplayMode = PropertyEditorDisplayMode.ValueOnly
+                            editor.DisplayMode = PropertyEditorDisplayMode.Label
                             extraButton.Text = "..."
                             extraButton.Tag = ExtraControlAction.BrowseDevice
                             ' This sets the initial state from the current AccessType.
@@ -176,8 +176,8 @@ Namespace UIPlatforms.Bacnet.Configuration.ViewModel
             ' Browsing is disabled only for the two shared internal access types. Every other
             ' value, including any added later, leaves it enabled.
             Return Not {
-                ExternalPointAccessType.SharedInternalInput,
-                ExternalPointAccessType.SharedInternalOutput}.Contains(viewModel.AccessType.Value)
+                ExternalPointAccessType.ReceiveBroadcastCOV,
+                ExternalPointAccessType.SendLocalBroadcastCOV}.Contains(viewModel.AccessType.Value)
         End Function
 
         Private Sub OnEditorVisibleChanged(sender As Object, e As EventArgs)

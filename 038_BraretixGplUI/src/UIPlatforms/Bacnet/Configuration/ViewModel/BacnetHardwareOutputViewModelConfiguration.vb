@@ -93,7 +93,7 @@ Partial Public Class BacnetHardwareOutputViewModelConfiguration
       If e.Property Is Me.Resource.SignalType Then
          ' The link depends on the signal type at the time the editor is created. A signal type
          ' change rebuilds the whole panel, which adds or drops the link.
-         If Resource.SignalType.Value = OutputSignalType.FloatingPair Then
+         If Resource.SignalType.Value = OutputSignalType.Floating Then
             CreateFloatingResourceLink(e.Editor)
          End If
       End If

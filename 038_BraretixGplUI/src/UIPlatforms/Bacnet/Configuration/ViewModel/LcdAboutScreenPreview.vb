@@ -112,17 +112,17 @@ Partial Public Class LcdAboutScreenPreview
     LayoutLogic.SuspendLayout(Me)
 
     Select Case Resource.AboutScreenStyle.Value
-      Case LcdScreenAboutPageDisplayStyle.Image
+      Case LcdScreenAboutPageDisplayStyle.ImageOnly
           Me.SplitContainer1.Panel1Collapsed = False
           Me.SplitContainer1.Panel2Collapsed = True
           Me.pnlImageConfiguration.Visible = True
           UpdateImagePreview()
-      Case LcdScreenAboutPageDisplayStyle.Screen
+      Case LcdScreenAboutPageDisplayStyle.TextOnly
           Me.SplitContainer1.Panel1Collapsed = True
           Me.SplitContainer1.Panel2Collapsed = False
           Me.pnlImageConfiguration.Visible = False
           UpdateLcdScreenPreview()
-      Case LcdScreenAboutPageDisplayStyle.ImageAndScreen
+      Case LcdScreenAboutPageDisplayStyle.ImageAndText
           Me.SplitContainer1.Panel1Collapsed = False
           Me.SplitContainer1.Panel2Collapsed = False
           Me.pnlImageConfiguration.Visible = True

@@ -138,7 +138,7 @@ Namespace UIPlatforms.ShortStack.Configuration.ViewModel
             Dim requestRes = Resource.GetHardwareOutputResource(CType(e.NewValue, Integer))
             ' Only outputs whose signal type is not None count as in use; a free output is
             ' accepted without a prompt.
-            If requestRes IsNot Nothing AndAlso requestRes.SignalType.Value <> Model.Configuration.ShortStack.OutputSignalType.None Then
+            If requestRes IsNot Nothing AndAlso requestRes.SignalType.Value <> Model.Configuration.ShortStack.OutputSignalType.Unassigned Then
                 Dim description = EnumTools.GetEnumMemberDescription(GetType(Model.Configuration.ShortStack.OutputSignalType), requestRes.SignalType.Value)
                 Dim messageResult = MessageBox.Show(String.Format("The output '{0}' is configured in '{1}'.{2}Do you still want to use it in the floating pair?", requestRes.Name, description, Environment.NewLine), [Shared].Runtime.ApplicationInformation.ApplicationName, MessageBoxButtons.YesNo, MessageBoxIcon.Question)
                 ' Any answer other than Yes, including closing the box, cancels the change.
