@@ -39,6 +39,7 @@ Public Class NumericPropertyEditor
     Private m_NullMode As NumericPropertyEditorNullMode = NumericPropertyEditorNullMode.GenerateOutOfRangeError
 
     Private m_Locked As Boolean
+    Private m_WriteEmptyStringAsNull As Boolean
 #Region "Constructor/Initialization/Dispose"
 
     Public Sub New()
@@ -511,6 +512,19 @@ Public Class NumericPropertyEditor
         Me.PositionExtendedControls()
     End Sub
 
+    ''' <summary>
+    ''' Specifies whether an empty text writes null to the property.
+    ''' </summary>
+    <Browsable(False), DefaultValue(False)> _
+    Public Property WriteEmptyStringAsNull As Boolean
+        Get
+            Return m_WriteEmptyStringAsNull
+        End Get
+        Set(value As Boolean)
+            m_WriteEmptyStringAsNull = value
+        End Set
+    End Property
+
     Protected Overrides Sub WritePropertyValue()
         If (Me.BoundProperty IsNot Nothing) Then
             If Not Me.Enabled Then Return
@@ -521,6 +535,12 @@ Public Class NumericPropertyEditor
                 If (Me.BoundProperty.HasAttribute(GetType(TimeConsumingValueChangeAttribute), True, True)) Then
                     System.Windows.Forms.Cursor.Current = Cursors.WaitCursor
                     oldCursor = True
+                End If
+                ' An empty text writes null when the editor is asked to.
+                If m_WriteEmptyStringAsNull AndAlso Me.GetActiveControl.Text.Trim.Length = 0 Then
+                    Me.ErrorProvider.SetError(Me.GetActiveControl, Me.CustomError)
+                    Me.BoundProperty.Value = Nothing
+                    Return
                 End If
                 Dim newValue As Double
                 Dim numericFormat As NumericRepresentationAttribute = Me.BoundProperty.GetAttribute(Of NumericRepresentationAttribute)()

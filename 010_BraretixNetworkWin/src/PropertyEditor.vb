@@ -894,6 +894,56 @@ Public MustInherit Class PropertyEditor
         Me.AdjustControls()
     End Sub
 
+#Region "Error messages"
+
+    Private m_ErrorControls As New List(Of Control)
+
+    ''' <summary>
+    ''' Gets the error shown on the editor: the custom error when one is set, else the error
+    ''' shown on one of its controls.
+    ''' </summary>
+    <Browsable(False)> _
+    Public ReadOnly Property EffectiveError As String
+        Get
+            If Not String.IsNullOrEmpty(m_CustomError) Then
+                Return m_CustomError
+            End If
+            For Each control As Control In m_ErrorControls
+                Dim message As String = Me.ErrorProvider.GetError(control)
+                If Not String.IsNullOrEmpty(message) Then
+                    Return message
+                End If
+            Next
+            Return String.Empty
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' Shows an error next to one of the editor's controls.
+    ''' </summary>
+    Protected Sub SetErrorMessage(ByVal control As Control, ByVal message As String)
+        If Not m_ErrorControls.Contains(control) Then
+            m_ErrorControls.Add(control)
+        End If
+        Me.ErrorProvider.SetError(control, message)
+    End Sub
+
+    ''' <summary>
+    ''' Removes the error shown next to one of the editor's controls.
+    ''' </summary>
+    Protected Sub ClearErrorMessage(ByVal control As Control)
+        Me.ErrorProvider.SetError(control, String.Empty)
+    End Sub
+
+    ''' <summary>
+    ''' Gets whether an error is shown on the editor.
+    ''' </summary>
+    Protected Function GetErrorState() As Boolean
+        Return Not String.IsNullOrEmpty(Me.EffectiveError)
+    End Function
+
+#End Region
+
     Protected Overridable Function GetDefaultReadOnlyDisplayMode() As PropertyEditorDisplayMode
         Return PropertyEditorDisplayMode.Readonly
     End Function

@@ -10,6 +10,7 @@ Public Class TextPropertyEditor
     Private m_MaxLength As Integer = 32767
     Private m_EditingControlWidth As Integer = 100
     Private m_AllowEmptyString As Boolean
+    Private m_CharacterCasing As Windows.Forms.CharacterCasing = Windows.Forms.CharacterCasing.Normal
 
     Private WithEvents m_TextBox As TextBox
     Private m_Label As Label
@@ -30,6 +31,20 @@ Public Class TextPropertyEditor
         Set(value As Integer)
             m_MaxLength = value
             If m_TextBox IsNot Nothing Then m_TextBox.MaxLength = value
+        End Set
+    End Property
+
+    ''' <summary>
+    ''' Specifies the case of the characters typed.
+    ''' </summary>
+    <Category("Braretix"), DefaultValue(GetType(Windows.Forms.CharacterCasing), "Normal")> _
+    Public Property CharacterCasing As Windows.Forms.CharacterCasing
+        Get
+            Return m_CharacterCasing
+        End Get
+        Set(value As Windows.Forms.CharacterCasing)
+            m_CharacterCasing = value
+            If m_TextBox IsNot Nothing Then m_TextBox.CharacterCasing = value
         End Set
     End Property
 
@@ -104,6 +119,7 @@ Public Class TextPropertyEditor
             m_TextBox.Anchor = AnchorStyles.Left Or AnchorStyles.Top
             m_TextBox.ReadOnly = (Me.DisplayMode = PropertyEditorDisplayMode.Readonly)
             m_TextBox.MaxLength = m_MaxLength
+            m_TextBox.CharacterCasing = m_CharacterCasing
             m_TextBox.Width = m_EditingControlWidth
             m_TextBox.TabIndex = 1
             ControlContainer.Controls.Add(m_TextBox)

@@ -1304,6 +1304,11 @@ Namespace Infragistics.Win.UltraWinTree
             End Select
         End Sub
         Public Event CellValueChanged As EventHandler(Of CellValueChangedEventArgs)
+
+        ''' <summary>Sets Scrollable back to its default (scroll bars shown when needed).</summary>
+        Public Sub ResetScrollable()
+            Scrollable = True
+        End Sub
     End Class
 
     Public Enum UltraTreeAction

@@ -21,6 +21,12 @@ Public Class PropertyContainerDynamicUI
     ''' </summary>
     Public Event UIBuilt As EventHandler
 
+    ''' <summary>
+    ''' Raised before the editors are checked for errors, so handlers can set the errors that
+    ''' depend on several properties.
+    ''' </summary>
+    Public Event EvaluateChildErrors As EventHandler
+
 #End Region
 
 #Region " Data Members... "
@@ -85,6 +91,7 @@ Public Class PropertyContainerDynamicUI
     Protected Overridable Sub ISupportsValidation_Validate() Implements ISupportsValidation.Validate
         ' Any control still in error fails validation with a generic exception. Callers get no
         ' detail about which field failed.
+        RaiseEvent EvaluateChildErrors(Me, EventArgs.Empty)
         Dim en = ObjectBindingHelper.GetFirstControlInError(Me, True)
         If en IsNot Nothing Then
             Throw New Exception("Configuration error")

@@ -14,7 +14,7 @@ Namespace Controls
 
         Private m_ScalingHelper As New ScalingHelper(New SizeF(1, 1))
 
-        Protected ReadOnly Property ScalingHelper() As ScalingHelper Implements IScalableControl.ScalingHelper
+        Public ReadOnly Property ScalingHelper() As ScalingHelper Implements IScalableControl.ScalingHelper
             Get
                 Return m_ScalingHelper
             End Get

@@ -101,6 +101,18 @@ Public Class DynamicArrayProperty(Of T As ResourceProperty)
     Public Shadows Sub Clear() Implements ICollection(Of T).Clear
         MyBase.Clear()
     End Sub
+    ''' <summary>Adds an element, as Add does.</summary>
+    Public Sub AddElement(element As T)
+        Add(element)
+    End Sub
+    ''' <summary>Removes an element, as Remove does.</summary>
+    Public Sub RemoveElement(element As T)
+        Remove(element)
+    End Sub
+    ''' <summary>Removes every element, as Clear does.</summary>
+    Public Sub ClearElements()
+        Clear()
+    End Sub
     Public Overrides Sub Save(force As Boolean)
         MyBase.Save(force)
         ' Snapshot taken after the base save, so it matches what was just saved.

@@ -240,7 +240,7 @@ Namespace Configuration.Variables
     ''' takes this VariableManager and must implement IPropertySubscriptionManager, or creation
     ''' throws.
     ''' </summary>
-    Public Function GetSubscriptionManager(Of T)() As IPropertySubscriptionManager
+    Public Function GetSubscriptionManager(Of T)() As T
       If Not Me.m_SubscriptionManagers.ContainsKey(GetType(T)) Then
         Dim m As IPropertySubscriptionManager = Activator.CreateInstance(GetType(T), Me)
         ' Enabled is set before Initialize, so a new manager starts in the current switch state.
@@ -248,7 +248,7 @@ Namespace Configuration.Variables
         m.Initialize()
         Me.m_SubscriptionManagers.Add(GetType(T), m)
       End If
-      Return Me.m_SubscriptionManagers.Item(GetType(T))
+      Return DirectCast(Me.m_SubscriptionManagers.Item(GetType(T)), T)
     End Function
 
     Private Sub EnableSubscriptionManagers()

@@ -99,18 +99,18 @@ Namespace UIPlatforms.NeuronChip
 
 			prop = New ShapePropertyInfo("TimeBase", GetType(TimerIntervalType), AddressOf OnGetTimerIntervalTypeValue, AddressOf OnSetTimerIntervalTypeValue, "The time base of the timer.", "Design", Nothing)
 			prop.DefaultValue = TimerIntervalType.Second
-			RegisterObjectProperty(GetType(Timer), prop)
+			RegisterObjectProperty(GetType(Blocks.Timer), prop)
 
 			prop = New ShapePropertyInfo("Format", GetType(String), AddressOf OnGetNvFormatValue, AddressOf OnSetNvFormatValue, "The format apply to the variable.", "Design", Nothing)
 			' The converter receives the device platform so it can list the formats that platform
 			' offers.
 			prop.Converter = New NetworkVariableFormatTypeConverter(Application.DevicePlatform)
-			RegisterObjectProperty(GetType(NetworkVariable), prop)
+			RegisterObjectProperty(GetType(Blocks.NetworkVariable), prop)
 
 			' The unit follows from the format, so this property has no setter and is read-only in
 			' the grid.
 			prop = New ShapePropertyInfo("Unit", GetType(String), AddressOf OnGetNvUnitValue, Nothing, "The unit of the variable according to the format.", "Design", Nothing)
-			RegisterObjectProperty(GetType(NetworkVariable), prop)
+			RegisterObjectProperty(GetType(Blocks.NetworkVariable), prop)
 
 
 			' HidePressureFormatAndUnit returns the sensor's PressureIsVisible flag. For any
@@ -187,7 +187,7 @@ Namespace UIPlatforms.NeuronChip
 			' This is decided once, when actions are created. A device whose TypeChange support
 			' changes later does not add or remove the menu entry.
 			If (DirectCast(Application.DevicePlatform.Device, INetworkObject).GetService(Of ILonService)().IsFeatureSupported(ServerFeature.NetworkVariableChangeType) = True) Then
-				RegisterObjectAction(GetType(NetworkVariable), action)
+				RegisterObjectAction(GetType(Blocks.NetworkVariable), action)
 			End If
 
 			' Synchronize Bindings is offered only while the device is online and the input can do
@@ -241,13 +241,13 @@ Namespace UIPlatforms.NeuronChip
 
 		Protected Overrides Sub CreateShapeManagementMethods()
 			MyBase.CreateShapeManagementMethods()
-			RegisterShapeManagementHandler(ShapeManagementEventType.ShapeAdded, GetType(Timer), AddressOf OnTimerBlockAdded)
+			RegisterShapeManagementHandler(ShapeManagementEventType.ShapeAdded, GetType(Blocks.Timer), AddressOf OnTimerBlockAdded)
 			RegisterShapeManagementHandler(ShapeManagementEventType.ShapeAdded, GetType(IMeasurementConvertible), AddressOf OnMeasurementConvertibleBlockAdded)
 			RegisterShapeManagementHandler(ShapeManagementEventType.ShapeAdded, GetType(FlowSensor), AddressOf OnFlowSensorBlockAdded)
 		End Sub
 
 		Private Sub OnTimerBlockAdded(ByVal sender As Object, ByVal e As ShapeEventArgs)
-			Dim timeBlock As Timer = DirectCast(e.Shape, Timer)
+			Dim timeBlock As Blocks.Timer = DirectCast(e.Shape, Blocks.Timer)
 		End Sub
 		''' <summary>
 		''' Set the measurement system of measurementConvertible blocks
@@ -454,7 +454,7 @@ Namespace UIPlatforms.NeuronChip
 
 		Private Sub OnNetworkVariableChangeType(ByVal action As ObjectActionInfo, ByVal obj As Object)
 			If IsDeviceConnected(True) Then
-				Dim nv As NetworkVariable = DirectCast(obj, NetworkVariable)
+				Dim nv As Blocks.NetworkVariable = DirectCast(obj, Blocks.NetworkVariable)
 
 				' The second argument selects the output side for NetworkVariableOutput blocks and
 				' the input side otherwise.
@@ -551,7 +551,7 @@ Namespace UIPlatforms.NeuronChip
 				Return String.Empty
 			End If
 
-			Dim resource As INetworkVariableChangeableType = CType(DirectCast(obj, NetworkVariable).IndexProperty.Resource, INetworkVariableChangeableType)
+			Dim resource As INetworkVariableChangeableType = CType(DirectCast(obj, Blocks.NetworkVariable).IndexProperty.Resource, INetworkVariableChangeableType)
 
 			If resource Is Nothing Then
 				Return String.Empty
@@ -566,7 +566,7 @@ Namespace UIPlatforms.NeuronChip
 				Return String.Empty
 			End If
 
-			Dim resource As INetworkVariableChangeableType = CType(DirectCast(obj, NetworkVariable).IndexProperty.Resource, INetworkVariableChangeableType)
+			Dim resource As INetworkVariableChangeableType = CType(DirectCast(obj, Blocks.NetworkVariable).IndexProperty.Resource, INetworkVariableChangeableType)
 
 			If resource Is Nothing Then
 				Return String.Empty
@@ -577,7 +577,7 @@ Namespace UIPlatforms.NeuronChip
 
 		Private Sub OnSetNvFormatValue(ByVal prop As ObjectPropertyInfo, ByVal obj As Object, ByVal value As Object)
 
-			Dim nvScalar As INetworkVariableChangeableType = CType(DirectCast(obj, NetworkVariable).IndexProperty.Resource, INetworkVariableChangeableType)
+			Dim nvScalar As INetworkVariableChangeableType = CType(DirectCast(obj, Blocks.NetworkVariable).IndexProperty.Resource, INetworkVariableChangeableType)
 
 			If nvScalar IsNot Nothing Then
 				' The format is created from the name alone, with no file scope or program ID.
@@ -587,7 +587,7 @@ Namespace UIPlatforms.NeuronChip
 		End Sub
 
 		Private Sub OnSetNviValueAction(ByVal action As ObjectActionInfo, ByVal obj As Object)
-			Dim nv As NetworkVariable = DirectCast(obj, NetworkVariable)
+			Dim nv As Blocks.NetworkVariable = DirectCast(obj, Blocks.NetworkVariable)
 			Dim networkVar As INetworkVariable = DirectCast(Application.DevicePlatform, NeuronChipPlatform).GetNetworkVariable(nv.Index, False)
 
 			If networkVar IsNot Nothing Then
@@ -787,7 +787,7 @@ Namespace UIPlatforms.NeuronChip
 				Return Nothing
 			End If
 
-			Dim timerBlock As Timer = DirectCast(obj, Timer)
+			Dim timerBlock As Blocks.Timer = DirectCast(obj, Blocks.Timer)
 			' The timer resource is looked up by the block's Index in the resource manager, not
 			' through IndexProperty.
 			Dim resource As NeuronChipTimerResource = CType(Application.ProjectManager.Project.ResourceManager.GetResourceInfo(GetType(NeuronChipTimerResource), timerBlock.Index), NeuronChipTimerResource)
@@ -800,7 +800,7 @@ Namespace UIPlatforms.NeuronChip
 		End Function
 
 		Private Sub OnSetTimerIntervalTypeValue(ByVal prop As ObjectPropertyInfo, ByVal obj As Object, ByVal value As Object)
-			Dim timerBlock As Timer = DirectCast(obj, Timer)
+			Dim timerBlock As Blocks.Timer = DirectCast(obj, Blocks.Timer)
 			Dim resource As NeuronChipTimerResource = CType(Application.ProjectManager.Project.ResourceManager.GetResourceInfo(GetType(NeuronChipTimerResource), timerBlock.Index), NeuronChipTimerResource)
 
 			If resource IsNot Nothing Then
