@@ -244,7 +244,7 @@ Namespace UIPlatforms.Bacnet
         ''' </summary>
         Protected Overrides Sub WriteInternalVariable(ByVal data As Byte())
             data(0) = &H30
-            Application.DevicePlatform.Device.GetService(Of IBacnetService)().SendPrivateData(6, data)
+            Application.DevicePlatform.Device.GetService(Of Network.Data.Bacnet.Services.IBacnetService)().SendPrivateData(6, data)
         End Sub
 
         Protected Overrides Function GetGroupBlockType(ByVal value As ModuleObjectCommandGroup) As Type

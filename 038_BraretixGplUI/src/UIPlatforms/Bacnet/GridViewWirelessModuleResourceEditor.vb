@@ -80,7 +80,7 @@ Namespace UIPlatforms.Bacnet
         Protected Overrides Function GetIndexList() As System.Collections.Generic.List(Of Integer)
             Dim indexList As New List(Of Integer)
 
-            Dim resources As List(Of Configuration.ResourceUsageInfo) = Application.ProjectManager.Project.ResourceManager.GetResources(GetType(BacnetWirelessModuleResource), True)
+            Dim resources As List(Of Model.Configuration.ResourceUsageInfo) = Application.ProjectManager.Project.ResourceManager.GetResources(GetType(BacnetWirelessModuleResource), True)
             For Each resource In resources
                 Dim wirelessModule = DirectCast(resource, BacnetWirelessModuleResource)
                 indexList.Add(wirelessModule.Index)

@@ -134,7 +134,7 @@ Public Class FloatingHardwareOutputConfiguration
         SetRangesForEditor(veDriveTime, 0.1, "0.##", 10, 600)
     End Sub
 
-    Private Sub SetRangesForEditor(ByVal editor As ValueEditor, ByVal scaling As Double, ByVal format As String, ByVal minValue As Double, ByVal maxValue As Double)
+    Private Sub SetRangesForEditor(ByVal editor As Network.Win.Lon.ValueEditor, ByVal scaling As Double, ByVal format As String, ByVal minValue As Double, ByVal maxValue As Double)
         editor.NumericScaling = scaling
         editor.NumericFormat = format
         editor.MinimumValue = minValue

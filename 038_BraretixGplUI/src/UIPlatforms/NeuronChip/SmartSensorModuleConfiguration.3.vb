@@ -118,7 +118,7 @@ Namespace UIPlatforms.NeuronChip
 
         End Sub
 
-        Private Sub SetRangesForEditor(ByVal editor As ValueEditor, ByVal scaling As Double, ByVal offset As Double, ByVal format As String, ByVal minValue As Double, ByVal maxValue As Double, ByVal customUnits As String)
+        Private Sub SetRangesForEditor(ByVal editor As Network.Win.Lon.ValueEditor, ByVal scaling As Double, ByVal offset As Double, ByVal format As String, ByVal minValue As Double, ByVal maxValue As Double, ByVal customUnits As String)
             editor.CustomUnits = customUnits
             editor.NumericOffset = offset
             editor.NumericFormat = format

@@ -27,7 +27,7 @@ Public Class GenericExtensionConfiguration
     ''' calling it again adds duplicates.
     ''' </summary>
     Public Sub InitializeComboBox()
-        For Each lGenericExtension As Configuration.Common.GenericExtensionInfo In Configuration.Common.GenericExtensionManager.GenericExtensions
+        For Each lGenericExtension As Model.Configuration.Common.GenericExtensionInfo In Model.Configuration.Common.GenericExtensionManager.GenericExtensions
             Me.epeExtensions.CustomEnumItems.Add(New Network.Win.CustomEnumItem(lGenericExtension.ExtensionId, lGenericExtension.Name, lGenericExtension.Name))
         Next
     End Sub

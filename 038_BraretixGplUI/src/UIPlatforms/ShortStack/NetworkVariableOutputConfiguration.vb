@@ -14,8 +14,8 @@ Public Class NetworkVariableOutputConfiguration
 
         ' Only a scalar type supplies increment limits; for any other type the increment editor is
         ' hidden.
-        If TypeOf nvResource.NetworkVariableType.TypeRootNode Is Drf.ScalarTreeNode Then
-            Dim tn = CType(nvResource.NetworkVariableType.TypeRootNode, Drf.ScalarTreeNode)
+        If TypeOf nvResource.Type.TypeRootNode Is Drf.ScalarTreeNode Then
+            Dim tn = CType(nvResource.Type.TypeRootNode, Drf.ScalarTreeNode)
 
             ' This replaces the designer's plus or minus float-max range with the type's absolute
             ' limits.

@@ -75,7 +75,7 @@ Namespace UIPlatforms.ShortStack
                 freeOutputs = 0
             End If
             If freeOutputs < 2 AndAlso showMessage Then
-                MessageBox.Show("No hardware outputs are available to create a floating pair.", ApplicationInformation.ApplicationName, MessageBoxButtons.OK, MessageBoxIcon.Information)
+                MessageBox.Show("No hardware outputs are available to create a floating pair.", Braretix.Shared.Runtime.ApplicationInformation.ApplicationName, MessageBoxButtons.OK, MessageBoxIcon.Information)
             End If
             Return freeOutputs
         End Function
@@ -92,7 +92,7 @@ Namespace UIPlatforms.ShortStack
             If resources.Count = 0 Then Return
             If newType Is Nothing Then
                 Dim current As String = If(resources(0).Type IsNot Nothing, resources(0).Type.ToString(), String.Empty)
-                Dim typeName As String = InputBox("Network variable type:", ApplicationInformation.ApplicationName, current)
+                Dim typeName As String = InputBox("Network variable type:", Braretix.Shared.Runtime.ApplicationInformation.ApplicationName, current)
                 If String.IsNullOrEmpty(typeName) OrElse typeName = current Then Return
                 newType = New TypeFormatInfo(typeName)
             End If

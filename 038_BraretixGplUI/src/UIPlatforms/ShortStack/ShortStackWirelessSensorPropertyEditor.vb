@@ -350,7 +350,7 @@ Public Class ShortStackWirelessSensorPropertyEditor
                     m_SensorTreeView.ResetScrollable()
 
                 Case PropertyEditorDisplayMode.Label
-                    Dim lSensor As Model.Configuration.Common.EnOceanDeviceInfo = Configuration.Common.EnOceanDeviceProfileManager.GetDeviceInfo(BoundProperty.Value)
+                    Dim lSensor As Model.Configuration.Common.EnOceanDeviceInfo = Model.Configuration.Common.EnOceanDeviceProfileManager.GetDeviceInfo(BoundProperty.Value)
                     If lSensor IsNot Nothing Then
                         m_Label.Text = lSensor.Name
                     Else

@@ -242,7 +242,7 @@ Public Class BacnetHardwareInputViewModelConfiguration
          ' The label has no parent during the first build, because refresh runs before the label
          ' is added to the table; suspend and resume are skipped then.
          If m_SignalYLabel.Parent IsNot Nothing Then
-            LayoutLogic.SuspendLayout(m_SignalYLabel.Parent)
+            Braretix.Win.Controls.LayoutLogic.SuspendLayout(m_SignalYLabel.Parent)
          End If
 
          Dim rangeAttribute As RangeAttribute
@@ -258,7 +258,7 @@ Public Class BacnetHardwareInputViewModelConfiguration
          End If
 
          If m_SignalYLabel.Parent IsNot Nothing Then
-            LayoutLogic.ResumeLayout(m_SignalYLabel.Parent)
+            Braretix.Win.Controls.LayoutLogic.ResumeLayout(m_SignalYLabel.Parent)
          End If
       End If
    End Sub
