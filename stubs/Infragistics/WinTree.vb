@@ -1290,6 +1290,15 @@ Namespace Infragistics.Win.UltraWinTree
             If Sorted Then Sort()
         End Sub
 
+        ''' <summary>Sorts again when the collection asks for a sort; the stand-in tree sorts all its nodes at once.</summary>
+        Public Sub RefreshSort(nodes As TreeNodesCollection)
+            If nodes.Override.Sort = SortType.Ascending OrElse nodes.Override.Sort = SortType.Descending Then
+                Sort()
+            Else
+                RefreshSort()
+            End If
+        End Sub
+
         Protected Overrides Sub OnItemDrag(e As ItemDragEventArgs)
             MyBase.OnItemDrag(e)
             OnSelectionDragStart()

@@ -29,7 +29,7 @@ Public Class HardwareOutputConfiguration
 
         Dim outputComponent As HardwareOutputComponent
 
-        outputComponent = CType(Me.Resource, ResourceUsageInfo).DevicePlatform.DeviceTemplate.GetComponent(GetType(HardwareOutputComponent))
+        outputComponent = CType(CType(Me.Resource, ResourceUsageInfo).DevicePlatform, BacnetPlatform).DeviceTemplate.GetComponent(GetType(HardwareOutputComponent))
         ' The features depend on the output index, so each output can allow different signal
         ' types.
         m_Features = outputComponent.GetHardwareOutputFeatures(Me.Resource.Index)

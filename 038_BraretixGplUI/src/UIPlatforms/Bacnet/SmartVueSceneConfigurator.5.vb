@@ -190,13 +190,13 @@ Namespace UIPlatforms.Bacnet
         Case TypeOf smartVueObject Is Model.Configuration.Common.SmartVueScene
           If CType(smartVueObject, Model.Configuration.Common.SmartVueScene).ParentScene Is Nothing Then
             Select Case CType(smartVueObject, Model.Configuration.Common.SmartVueScene).Section
-              Case Model.Configuration.Common.SmartVueSceneSection.MainRollingScene
+              Case Model.Configuration.Common.SmartVueSceneSection.MainRollingScenes
                 image = NodeImage.MainRolling
-              Case Model.Configuration.Common.SmartVueSceneSection.QuikEditScene
+              Case Model.Configuration.Common.SmartVueSceneSection.QuickEdit
                 image = NodeImage.QuikEdit
-              Case Model.Configuration.Common.SmartVueSceneSection.MenuScene
+              Case Model.Configuration.Common.SmartVueSceneSection.MenuScenes
                 image = NodeImage.Menu
-              Case Model.Configuration.Common.SmartVueSceneSection.AdvancedMenuScene
+              Case Model.Configuration.Common.SmartVueSceneSection.AdvancedMenuScenes
                 image = NodeImage.AdvancedMenu
             End Select
           Else
@@ -486,7 +486,7 @@ Namespace UIPlatforms.Bacnet
       Dim parentNode As IG.UltraTreeNode
 
       ' Add the new register to the subnode of its section
-      parentNode = CType(IIf(e.Register.Section = Model.Configuration.Common.SmartVueRegisterSection.ConfigurationRegister,
+      parentNode = CType(IIf(e.Register.Section = Model.Configuration.Common.SmartVueRegisterSection.ConstantRegisters,
                   utwMenu.Nodes.Item("Registers").Nodes.Item("StandardRegisters"),
                   utwMenu.Nodes.Item("Registers").Nodes.Item("SharedRegisters")), IG.UltraTreeNode)
 

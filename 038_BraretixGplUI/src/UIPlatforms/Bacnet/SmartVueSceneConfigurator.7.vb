@@ -69,9 +69,9 @@ Partial Public Class SmartVueSceneConfigurator
                 End If
 
                 ' Registers in any other section still get their handlers but get no tree node.
-                If register.Section = SmartVueRegisterSection.Standard Then
+                If register.Section = SmartVueRegisterSection.StandardRegisters Then
                     AddItemIntoView(register, utwMenu.Nodes("Registers").Nodes("StandardRegisters"), -1, False, False)
-                ElseIf register.Section = SmartVueRegisterSection.[Shared] Then
+                ElseIf register.Section = SmartVueRegisterSection.SharedRegisters Then
                     AddItemIntoView(register, utwMenu.Nodes("Registers").Nodes("SharedRegisters"), -1, False, False)
                 End If
             End If
@@ -112,8 +112,8 @@ Partial Public Class SmartVueSceneConfigurator
 
     Private Sub InitializeTreeViewNodes()
         ' These tags let a register node tell which section it belongs to.
-        utwMenu.Nodes("Registers").Nodes("StandardRegisters").Tag = SmartVueRegisterSection.Standard
-        utwMenu.Nodes("Registers").Nodes("SharedRegisters").Tag = SmartVueRegisterSection.[Shared]
+        utwMenu.Nodes("Registers").Nodes("StandardRegisters").Tag = SmartVueRegisterSection.StandardRegisters
+        utwMenu.Nodes("Registers").Nodes("SharedRegisters").Tag = SmartVueRegisterSection.SharedRegisters
 
         utwMenu.Nodes("SharedOptions").Tag = Resource.Config
         utwMenu.Nodes("CompilationErrors").Visible = False

@@ -38,7 +38,7 @@ Namespace UIPlatforms.Bacnet
       'handles special scene
       If scene.SceneType = SmartVueSceneType.AddressDeviceSelect Then
         'address with default register
-        Dim item As New CustomEnumItem(m_SceneManager.DefaultRegisters(SmartVueConstantRegisterType.DeviceAddress))
+        Dim item As New CustomEnumItem(m_SceneManager.DefaultRegisters(SmartVueDefaultRegisters.MacAddress))
         item.DisplayMode = CustomEnumDisplayMode.NumericValue
         epeSceneRegisters.CustomEnumItems.Add(item)
         epeSceneRegisters.RefreshValue()
@@ -50,7 +50,7 @@ Namespace UIPlatforms.Bacnet
 
       ElseIf scene.SceneType = SmartVueSceneType.ZoneCalibrationTemp Then
         'smart vuezonecalibration temperature
-        Dim itemSpaceTemp As New CustomEnumItem(m_SceneManager.DefaultRegisters(SmartVueConstantRegisterType.SmartVueZoneCalibrationTemp))
+        Dim itemSpaceTemp As New CustomEnumItem(m_SceneManager.DefaultRegisters(SmartVueDefaultRegisters.SpaceTemperature))
         itemSpaceTemp.DisplayMode = CustomEnumDisplayMode.NumericValue
         epeSceneRegisters.CustomEnumItems.Add(itemSpaceTemp)
         epeSceneRegisters.RefreshValue()
@@ -59,7 +59,7 @@ Namespace UIPlatforms.Bacnet
 
       ElseIf scene.SceneType = SmartVueSceneType.ZoneCalibrationHumidity Then
         'smart vuezonecalibration humidity
-        Dim itemHumidity As New CustomEnumItem(m_SceneManager.DefaultRegisters(SmartVueConstantRegisterType.SmartVueZoneCalibrationHumidity))
+        Dim itemHumidity As New CustomEnumItem(m_SceneManager.DefaultRegisters(SmartVueDefaultRegisters.RelativeHumidity))
         itemHumidity.DisplayMode = CustomEnumDisplayMode.NumericValue
         epeSceneRegisters.CustomEnumItems.Add(itemHumidity)
         epeSceneRegisters.RefreshValue()
@@ -68,7 +68,7 @@ Namespace UIPlatforms.Bacnet
 
       ElseIf scene.SceneType = SmartVueSceneType.ZoneCalibrationCo2 Then
         'smart vuezonecalibration co2
-        Dim itemCO2 As New CustomEnumItem(m_SceneManager.DefaultRegisters(SmartVueConstantRegisterType.SmartVueZoneCalibrationCo2))
+        Dim itemCO2 As New CustomEnumItem(m_SceneManager.DefaultRegisters(SmartVueDefaultRegisters.CO2))
         itemCO2.DisplayMode = CustomEnumDisplayMode.NumericValue
         epeSceneRegisters.CustomEnumItems.Add(itemCO2)
         epeSceneRegisters.RefreshValue()
@@ -105,13 +105,13 @@ Namespace UIPlatforms.Bacnet
       epeSceneRegisters.ProgrammerVisible = True
 
       ' Show only if scene value is not a list index
-      epeDecimals.Visible = (scene.SceneValue.Value IsNot m_SceneManager.DefaultRegisters(SmartVueConstantRegisterType.DeviceAddress))
-      epeIncrement.Visible = (scene.SceneValue.Value IsNot m_SceneManager.DefaultRegisters(SmartVueConstantRegisterType.DeviceAddress)) AndAlso
+      epeDecimals.Visible = (scene.SceneValue.Value IsNot m_SceneManager.DefaultRegisters(SmartVueDefaultRegisters.MacAddress))
+      epeIncrement.Visible = (scene.SceneValue.Value IsNot m_SceneManager.DefaultRegisters(SmartVueDefaultRegisters.MacAddress)) AndAlso
                              Not scene.Precision.Value = SmartVueDisplayPrecision.TextNumerical
       ' Limits are hidden for address and humidity calibration, while temperature and CO2
       ' calibration keep them.
-      pnlLimits.ProgrammerVisible = (scene.SceneValue.Value IsNot m_SceneManager.DefaultRegisters(SmartVueConstantRegisterType.DeviceAddress)) AndAlso
-                                  (scene.SceneValue.Value IsNot m_SceneManager.DefaultRegisters(SmartVueConstantRegisterType.SmartVueZoneCalibrationHumidity))
+      pnlLimits.ProgrammerVisible = (scene.SceneValue.Value IsNot m_SceneManager.DefaultRegisters(SmartVueDefaultRegisters.MacAddress)) AndAlso
+                                  (scene.SceneValue.Value IsNot m_SceneManager.DefaultRegisters(SmartVueDefaultRegisters.RelativeHumidity))
       ' Text limits are refreshed only when the panel is shown and at least one limit is enabled.
       If pnlLimits.ProgrammerVisible = True Then
         If scene.EnableLowLimit.Value OrElse scene.EnableHighLimit.Value Then
@@ -225,7 +225,7 @@ Namespace UIPlatforms.Bacnet
 
       If scene.SceneType = SmartVueSceneType.BaudRate Then
         'baud rate
-        Dim itemBaudrate As New CustomEnumItem(m_SceneManager.DefaultRegisters(SmartVueConstantRegisterType.BaudRate))
+        Dim itemBaudrate As New CustomEnumItem(m_SceneManager.DefaultRegisters(SmartVueDefaultRegisters.BaudRate))
         itemBaudrate.DisplayMode = CustomEnumDisplayMode.NumericValue
         epeSelectValueRegisters.CustomEnumItems.Add(itemBaudrate)
 

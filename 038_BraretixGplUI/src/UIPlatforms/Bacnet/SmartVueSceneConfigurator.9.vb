@@ -55,7 +55,7 @@ Namespace UIPlatforms.Bacnet
                     ' check the section.
                     For Each register As SmartVueRegister In m_SceneManager.GetAllRegisters()
                         If register.IsVisibleToUser Then
-                            If register.Section = SmartVueRegisterSection.Local OrElse register.Section = SmartVueRegisterSection.Shared Then
+                            If register.Section = SmartVueRegisterSection.StandardRegisters OrElse register.Section = SmartVueRegisterSection.SharedRegisters Then
                                 displayedRegisters.Add(register)
                             End If
                         End If
@@ -92,10 +92,10 @@ Namespace UIPlatforms.Bacnet
 
                 ' Local bindings live on the resource itself, and shared bindings live on its
                 ' Config. Registers in any other section show an empty binding column.
-                If register.Section = SmartVueRegisterSection.Local Then
+                If register.Section = SmartVueRegisterSection.StandardRegisters Then
                     registerBindingInfo = SmartVueBindingInfoObjectHelper.GetRegisterBindingInfo(Resource.RegisterBindings, register)
 
-                ElseIf register.Section = SmartVueRegisterSection.Shared Then
+                ElseIf register.Section = SmartVueRegisterSection.SharedRegisters Then
                     registerBindingInfo = SmartVueBindingInfoObjectHelper.GetRegisterBindingInfo(Resource.Config.RegisterBindings, register)
                 End If
 
@@ -208,7 +208,7 @@ Namespace UIPlatforms.Bacnet
                 Case "MainRollingScenes"
                     lbTitleFormat = "Main Rolling Scene List ({0})"
                     For Each scene As SmartVueScene In m_SceneManager.GetAllScenes()
-                        If scene.Section = SmartVueSceneSection.Main Then
+                        If scene.Section = SmartVueSceneSection.MainRollingScenes Then
                             displayedScenes.Add(scene)
                         End If
                     Next
@@ -226,7 +226,7 @@ Namespace UIPlatforms.Bacnet
                 Case "MenuScenes"
                     lbTitleFormat = "Menu Scene List ({0})"
                     For Each scene As SmartVueScene In m_SceneManager.GetAllScenes()
-                        If scene.Section = SmartVueSceneSection.Menu Then
+                        If scene.Section = SmartVueSceneSection.MenuScenes Then
                             displayedScenes.Add(scene)
                         End If
                     Next
@@ -235,7 +235,7 @@ Namespace UIPlatforms.Bacnet
                 Case "AdvancedMenuScenes"
                     lbTitleFormat = "Advanced Menu Scene List ({0})"
                     For Each scene As SmartVueScene In m_SceneManager.GetAllScenes()
-                        If scene.Section = SmartVueSceneSection.AdvancedMenu Then
+                        If scene.Section = SmartVueSceneSection.AdvancedMenuScenes Then
                             displayedScenes.Add(scene)
                         End If
                     Next
@@ -357,14 +357,14 @@ Namespace UIPlatforms.Bacnet
                 ' nothing selected cannot fail. The date and time formats are offered only while
                 ' the selected tree node holds a scene whose function is MainRolling.
                 If Me.utwMenu.SelectedNodes.Count > 0 AndAlso TypeOf CType(Me.utwMenu.SelectedNodes(0), UltraTreeNode).Tag Is SmartVueScene AndAlso CType(CType(Me.utwMenu.SelectedNodes(0), UltraTreeNode).Tag, SmartVueScene).SceneFunction.Value = SmartVueSceneFunction.MainRolling Then
-                    Dim cadidateCustomEnumItemName As String = EnumTools.GetEnumMemberDescription(GetType(SmartVueDateTimeFormat), SmartVueDateTimeFormat.ndate)
-                    editor.CustomEnumItems.Add(New CustomEnumItem(SmartVueDateTimeFormat.ndate, cadidateCustomEnumItemName, cadidateCustomEnumItemName, New SmartVueValueHolder(SmartVueDateTimeFormat.ndate)))
+                    Dim cadidateCustomEnumItemName As String = EnumTools.GetEnumMemberDescription(GetType(SmartVueDateTimeFormat), SmartVueDateTimeFormat.[Date])
+                    editor.CustomEnumItems.Add(New CustomEnumItem(SmartVueDateTimeFormat.[Date], cadidateCustomEnumItemName, cadidateCustomEnumItemName, New SmartVueValueHolder(SmartVueDateTimeFormat.[Date])))
 
-                    cadidateCustomEnumItemName = EnumTools.GetEnumMemberDescription(GetType(SmartVueDateTimeFormat), SmartVueDateTimeFormat.ntime24_minute)
-                    editor.CustomEnumItems.Add(New CustomEnumItem(SmartVueDateTimeFormat.ntime24_minute, cadidateCustomEnumItemName, cadidateCustomEnumItemName, New SmartVueValueHolder(SmartVueDateTimeFormat.ntime24_minute)))
+                    cadidateCustomEnumItemName = EnumTools.GetEnumMemberDescription(GetType(SmartVueDateTimeFormat), SmartVueDateTimeFormat.Time24h)
+                    editor.CustomEnumItems.Add(New CustomEnumItem(SmartVueDateTimeFormat.Time24h, cadidateCustomEnumItemName, cadidateCustomEnumItemName, New SmartVueValueHolder(SmartVueDateTimeFormat.Time24h)))
 
-                    cadidateCustomEnumItemName = EnumTools.GetEnumMemberDescription(GetType(SmartVueDateTimeFormat), SmartVueDateTimeFormat.ntime24_second)
-                    editor.CustomEnumItems.Add(New CustomEnumItem(SmartVueDateTimeFormat.ntime24_second, cadidateCustomEnumItemName, cadidateCustomEnumItemName, New SmartVueValueHolder(SmartVueDateTimeFormat.ntime24_second)))
+                    cadidateCustomEnumItemName = EnumTools.GetEnumMemberDescription(GetType(SmartVueDateTimeFormat), SmartVueDateTimeFormat.Time)
+                    editor.CustomEnumItems.Add(New CustomEnumItem(SmartVueDateTimeFormat.Time, cadidateCustomEnumItemName, cadidateCustomEnumItemName, New SmartVueValueHolder(SmartVueDateTimeFormat.Time)))
                 End If
 
                 ' 'Text' is always the last item, whatever the selected scene is.
@@ -499,10 +499,10 @@ Namespace UIPlatforms.Bacnet
         ''' for them.
         ''' </summary>
         Private Function GetRegisterBindingInfo(ByVal register As SmartVueRegister) As SmartVueBindingInfo
-            If register.Section = SmartVueRegisterSection.Local Then
+            If register.Section = SmartVueRegisterSection.StandardRegisters Then
                 Return SmartVueBindingInfoObjectHelper.GetRegisterBindingInfo(Resource.RegisterBindings, register)
 
-            ElseIf register.Section = SmartVueRegisterSection.Shared Then
+            ElseIf register.Section = SmartVueRegisterSection.SharedRegisters Then
                 Return SmartVueBindingInfoObjectHelper.GetRegisterBindingInfo(Resource.Config.RegisterBindings, register)
             End If
 
@@ -516,9 +516,9 @@ Namespace UIPlatforms.Bacnet
         ''' </summary>
         Private Sub RemoveRegisterBindingInfo(ByVal bindingInfo As SmartVueBindingInfo)
             If bindingInfo IsNot Nothing AndAlso bindingInfo.Register.Value IsNot Nothing Then
-                If bindingInfo.Register.Value.Section = SmartVueRegisterSection.Local Then
+                If bindingInfo.Register.Value.Section = SmartVueRegisterSection.StandardRegisters Then
                     Resource.RegisterBindings.Remove(bindingInfo)
-                ElseIf bindingInfo.Register.Value.Section = SmartVueRegisterSection.Shared Then
+                ElseIf bindingInfo.Register.Value.Section = SmartVueRegisterSection.SharedRegisters Then
                     Resource.Config.RegisterBindings.Remove(bindingInfo)
                 End If
             End If

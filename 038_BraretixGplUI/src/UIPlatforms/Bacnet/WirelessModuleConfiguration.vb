@@ -193,7 +193,7 @@ Public Class WirelessModuleConfiguration
             ' CreateStateTextPropertyEditor.
             Dim configPanel As Control = configTab.Controls.Item(String.Format("{0}{1}_{2}", inputResource.CustomInputName.Value, "Configuration", "Panel"))
             ' The state-text panel is usable only while the mode is StateText.
-            If configPanel IsNot Nothing Then configPanel.Enabled = e.NewValue = EnOcean.RockerToggleMode.StateText
+            If configPanel IsNot Nothing Then configPanel.Enabled = e.NewValue = EnOcean.RockerToggleMode.Normal
         End If
         
     End Sub
@@ -439,7 +439,7 @@ Public Class WirelessModuleConfiguration
                         If EnOcean.IsRockerSwitch(CInt(profile)) Then
                             ' Version 2.1 inputs keep the bit in EEP2X_Options; all others use
                             ' Options.
-                            If inputResource.ProfileVersion = BacnetWirelessInputResource.EnOceanProfileVersion.Version2_1 Then
+                            If inputResource.ProfileVersion = BacnetWirelessInputResource.EnOceanProfileVersion.V2x Then
                                 ' The panel must already exist, which
                                 ' CreateStateTextPropertyEditor has just ensured.
                                 configGroupBox.Controls.Item(configGroupBox.Name & "_" & "Panel").Enabled = inputResource.EEP2X_Options.Bits(2).Value = 1

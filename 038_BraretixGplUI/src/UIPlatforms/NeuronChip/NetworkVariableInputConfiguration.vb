@@ -106,7 +106,7 @@ Public Class NetworkVariableInputConfiguration
         Dim oNV = DirectCast(m_Resource.ResourceManager.Project.DevicePlatform, NeuronChipPlatform).GetNetworkVariable(m_Resource.Index, False)
 
         ' The warning icon is shown and hidden together with its label.
-        lblIsBoundWarning.Visible = oNV.IsBound
+        lblIsBoundWarning.Visible = Network.Data.Lon.NetworkVariableExtensions.IsBound(oNV)
         picWarning.Visible = lblIsBoundWarning.Visible
 
     End Sub

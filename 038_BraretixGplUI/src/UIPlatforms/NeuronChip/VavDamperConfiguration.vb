@@ -130,7 +130,7 @@ Public Class VavDamperConfiguration
         End If
 
         ' Drive time is hidden for VavS devices and shown for all others.
-        If m_Resource.DevicePlatform.IsVavS Then
+        If CType(m_Resource.DevicePlatform, Model.Platforms.NeuronChip.NeuronChipPlatform).IsVavS Then
 
             veDriveTime.ProgrammerVisible = False
 

@@ -49,7 +49,7 @@ Namespace UIPlatforms.ShortStack
             data(0) = CByte(DirectCast(PidResource, ResourceUsageInfo).Index)
             Braretix.Shared.Tools.BinaryConverter.PutBytes(value, data, 1, Endianness.BigEndian)
             ' Throws InvalidCastException unless the device platform is a ShortStackPlatform.
-            DirectCast(Application.DevicePlatform, ShortStackPlatform).SendPrivateTransferMessage(ExplicitMessageType.Write, PrivateTransferService.PrivateTransferLonObjectModelService, data)
+            DirectCast(Application.DevicePlatform, ShortStackPlatform).SendPrivateTransferMessage(ExplicitMessageType.Write, PrivateTransferService.ReadWritePidData, data)
         End Sub
 
         Public Sub ReturnSetpointToAuto() Implements Braretix.Gpl.UI.UIPlatforms.IPidControlHelper.ReturnSetpointToAuto
@@ -64,7 +64,7 @@ Namespace UIPlatforms.ShortStack
             ' Values stay NaN when the device gives no reply.
             Dim pid As New PidData(Single.NaN, Single.NaN, Single.NaN)
             data(0) = CByte(DirectCast(PidResource, ResourceUsageInfo).Index)
-            operate = DirectCast(Application.DevicePlatform, ShortStackPlatform).SendPrivateTransferMessage(ExplicitMessageType.Read, PrivateTransferService.PrivateTransferLonObjectModelService, data)
+            operate = DirectCast(Application.DevicePlatform, ShortStackPlatform).SendPrivateTransferMessage(ExplicitMessageType.Read, PrivateTransferService.ReadWritePidData, data)
             ' The reply holds input, setpoint and output as big-endian Singles at offsets 0, 4 and
             ' 8, so it needs at least 12 bytes.
             If operate IsNot Nothing Then

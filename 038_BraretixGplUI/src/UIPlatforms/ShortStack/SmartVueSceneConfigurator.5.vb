@@ -29,13 +29,13 @@ Partial Public Class SmartVueSceneConfigurator
         ' section.
         If parentNode.Key = "Scenes" Then
             smartVueNode.Override.LabelEdit = DefaultableBoolean.False
-            If smartVueObject Is m_SceneManager.RootScenes(SmartVueSceneSection.MainPage) Then
+            If smartVueObject Is m_SceneManager.RootScenes(SmartVueSceneSection.MainRollingScenes) Then
                 smartVueNode.Key = "MainRollingScenes"
             ElseIf smartVueObject Is m_SceneManager.RootScenes(SmartVueSceneSection.QuickEdit) Then
                 smartVueNode.Key = "QuickEditScenes"
-            ElseIf smartVueObject Is m_SceneManager.RootScenes(SmartVueSceneSection.Menu) Then
+            ElseIf smartVueObject Is m_SceneManager.RootScenes(SmartVueSceneSection.MenuScenes) Then
                 smartVueNode.Key = "MenuScenes"
-            ElseIf smartVueObject Is m_SceneManager.RootScenes(SmartVueSceneSection.AdvancedMenu) Then
+            ElseIf smartVueObject Is m_SceneManager.RootScenes(SmartVueSceneSection.AdvancedMenuScenes) Then
                 smartVueNode.Key = "AdvancedMenuScenes"
             End If
         End If
@@ -63,13 +63,13 @@ Partial Public Class SmartVueSceneConfigurator
                 Dim currentScene As SmartVueScene = CType(smartVueObject, SmartVueScene)
                 If currentScene.ParentScene Is Nothing Then
                     Select Case currentScene.Section
-                        Case SmartVueSceneSection.MainPage
+                        Case SmartVueSceneSection.MainRollingScenes
                             Return NodeImage.MainRolling
                         Case SmartVueSceneSection.QuickEdit
                             Return NodeImage.QuikEdit
-                        Case SmartVueSceneSection.Menu
+                        Case SmartVueSceneSection.MenuScenes
                             Return NodeImage.Menu
-                        Case SmartVueSceneSection.AdvancedMenu
+                        Case SmartVueSceneSection.AdvancedMenuScenes
                             Return NodeImage.AdvancedMenu
                     End Select
                 Else
@@ -328,7 +328,7 @@ Partial Public Class SmartVueSceneConfigurator
 
         ' IIf evaluates both lookups every time. Any section other than Standard goes under
         ' SharedRegisters.
-        Dim containerNode As UltraTreeNode = IIf(e.Register.Section = SmartVueRegisterSection.Standard, _
+        Dim containerNode As UltraTreeNode = IIf(e.Register.Section = SmartVueRegisterSection.StandardRegisters, _
                 utwMenu.Nodes("Registers").Nodes("StandardRegisters"), _
                 utwMenu.Nodes("Registers").Nodes("SharedRegisters"))
         AddItemIntoView(e.Register, containerNode, -1, m_SelectAddedTreeNode, m_InvokeBeginEdit)

@@ -337,9 +337,9 @@ Partial Public Class SmartVueSceneConfigurator
           End If
         End If
         ' Registers in any other section are not shown in the tree.
-        If reg.Section = SmartVueRegisterSection.Standard Then
+        If reg.Section = SmartVueRegisterSection.StandardRegisters Then
           AddItemIntoView(reg, utwMenu.Nodes("Registers").Nodes("StandardRegisters"), -1, False, False)
-        ElseIf reg.Section = SmartVueRegisterSection.Shared Then
+        ElseIf reg.Section = SmartVueRegisterSection.SharedRegisters Then
           AddItemIntoView(reg, utwMenu.Nodes("Registers").Nodes("SharedRegisters"), -1, False, False)
         End If
       End If
@@ -367,8 +367,8 @@ Partial Public Class SmartVueSceneConfigurator
   End Sub
 
   Private Sub InitializeTreeViewNodes()
-    utwMenu.Nodes("Registers").Nodes("StandardRegisters").Tag = SmartVueRegisterSection.Standard
-    utwMenu.Nodes("Registers").Nodes("SharedRegisters").Tag = SmartVueRegisterSection.Shared
+    utwMenu.Nodes("Registers").Nodes("StandardRegisters").Tag = SmartVueRegisterSection.StandardRegisters
+    utwMenu.Nodes("Registers").Nodes("SharedRegisters").Tag = SmartVueRegisterSection.SharedRegisters
 
     ' Category nodes carry their section, or the shared configuration, in the Tag instead of an
     ' entity.

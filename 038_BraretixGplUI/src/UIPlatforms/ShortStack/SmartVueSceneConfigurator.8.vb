@@ -59,7 +59,7 @@ Partial Public Class SmartVueSceneConfigurator
                     If (register.IsVisibleToUser = False) Then
                         Continue For
                     End If
-                    If (register.Section = SmartVueRegisterSection.Local) OrElse (register.Section = SmartVueRegisterSection.Shared) Then
+                    If (register.Section = SmartVueRegisterSection.StandardRegisters) OrElse (register.Section = SmartVueRegisterSection.SharedRegisters) Then
                         registers.Add(register)
                     End If
                 Next
@@ -96,9 +96,9 @@ Partial Public Class SmartVueSceneConfigurator
 
             ' This is the same lookup as GetRegisterBindingInfo. Registers in other sections keep
             ' the binding column blank.
-            If register.Section = SmartVueRegisterSection.Local Then
+            If register.Section = SmartVueRegisterSection.StandardRegisters Then
                 bindingInfo = SmartVueBindingInfoObjectHelper.GetRegisterBindingInfo(Me.Resource.RegisterBindings, register)
-            ElseIf register.Section = SmartVueRegisterSection.Shared Then
+            ElseIf register.Section = SmartVueRegisterSection.SharedRegisters Then
                 bindingInfo = SmartVueBindingInfoObjectHelper.GetRegisterBindingInfo(Me.Resource.Config.RegisterBindings, register)
             End If
 
@@ -244,7 +244,7 @@ Partial Public Class SmartVueSceneConfigurator
             Case "MainRollingScenes"
                 groupBoxText = "Main Rolling Scene List ({0})"
                 For Each sceneItem In Me.m_SceneManager.GetAllScenes()
-                    If (sceneItem.Section = SmartVueSceneSection.MainRolling) Then
+                    If (sceneItem.Section = SmartVueSceneSection.MainRollingScenes) Then
                         scenes.Add(sceneItem)
                     End If
                 Next
@@ -260,7 +260,7 @@ Partial Public Class SmartVueSceneConfigurator
             Case "MenuScenes"
                 groupBoxText = "Menu Scene List ({0})"
                 For Each sceneItem In Me.m_SceneManager.GetAllScenes()
-                    If (sceneItem.Section = SmartVueSceneSection.Menu) Then
+                    If (sceneItem.Section = SmartVueSceneSection.MenuScenes) Then
                         scenes.Add(sceneItem)
                     End If
                 Next
@@ -268,7 +268,7 @@ Partial Public Class SmartVueSceneConfigurator
             Case "AdvancedMenuScenes"
                 groupBoxText = "Advanced Menu Scene List ({0})"
                 For Each sceneItem In Me.m_SceneManager.GetAllScenes()
-                    If (sceneItem.Section = SmartVueSceneSection.AdvancedMenu) Then
+                    If (sceneItem.Section = SmartVueSceneSection.AdvancedMenuScenes) Then
                         scenes.Add(sceneItem)
                     End If
                 Next
@@ -419,12 +419,12 @@ Partial Public Class SmartVueSceneConfigurator
             If Me.utwMenu.SelectedNodes.Count > 0 AndAlso TypeOf DirectCast(Me.utwMenu.SelectedNodes(0), UltraTreeNode).Tag Is SmartVueScene AndAlso _
                DirectCast(DirectCast(Me.utwMenu.SelectedNodes(0), UltraTreeNode).Tag, SmartVueScene).SceneFunction.Value = SmartVueSceneFunction.Display Then
                 'Add formats
-                Dim description = EnumTools.GetEnumMemberDescription(GetType(SmartVueDateTimeFormat), SmartVueDateTimeFormat.MMDD)
-                editor.CustomEnumItems.Add(New CustomEnumItem(CType(SmartVueDateTimeFormat.MMDD, Long), description, description, New SmartVueValueHolder(SmartVueDateTimeFormat.MMDD)))
-                description = EnumTools.GetEnumMemberDescription(GetType(SmartVueDateTimeFormat), SmartVueDateTimeFormat.HHMM)
-                editor.CustomEnumItems.Add(New CustomEnumItem(CType(SmartVueDateTimeFormat.HHMM, Long), description, description, New SmartVueValueHolder(SmartVueDateTimeFormat.HHMM)))
-                description = EnumTools.GetEnumMemberDescription(GetType(SmartVueDateTimeFormat), SmartVueDateTimeFormat.HHMMSS)
-                editor.CustomEnumItems.Add(New CustomEnumItem(CType(SmartVueDateTimeFormat.HHMMSS, Long), description, description, New SmartVueValueHolder(SmartVueDateTimeFormat.HHMMSS)))
+                Dim description = EnumTools.GetEnumMemberDescription(GetType(SmartVueDateTimeFormat), SmartVueDateTimeFormat.MonthAndDay)
+                editor.CustomEnumItems.Add(New CustomEnumItem(CType(SmartVueDateTimeFormat.MonthAndDay, Long), description, description, New SmartVueValueHolder(SmartVueDateTimeFormat.MonthAndDay)))
+                description = EnumTools.GetEnumMemberDescription(GetType(SmartVueDateTimeFormat), SmartVueDateTimeFormat.Time24h)
+                editor.CustomEnumItems.Add(New CustomEnumItem(CType(SmartVueDateTimeFormat.Time24h, Long), description, description, New SmartVueValueHolder(SmartVueDateTimeFormat.Time24h)))
+                description = EnumTools.GetEnumMemberDescription(GetType(SmartVueDateTimeFormat), SmartVueDateTimeFormat.Time)
+                editor.CustomEnumItems.Add(New CustomEnumItem(CType(SmartVueDateTimeFormat.Time, Long), description, description, New SmartVueValueHolder(SmartVueDateTimeFormat.Time)))
             End If
 
             'Add Text
@@ -484,9 +484,9 @@ Partial Public Class SmartVueSceneConfigurator
     ''' no binding and returns Nothing.
     ''' </summary>
     Private Function GetRegisterBindingInfo(ByVal register As SmartVueRegister) As SmartVueBindingInfo
-        If (register.Section = SmartVueRegisterSection.Local) Then
+        If (register.Section = SmartVueRegisterSection.StandardRegisters) Then
             Return SmartVueBindingInfoObjectHelper.GetRegisterBindingInfo(Me.Resource.RegisterBindings, register)
-        ElseIf (register.Section = SmartVueRegisterSection.Shared) Then
+        ElseIf (register.Section = SmartVueRegisterSection.SharedRegisters) Then
             Return SmartVueBindingInfoObjectHelper.GetRegisterBindingInfo(Me.Resource.Config.RegisterBindings, register)
         End If
         Return Nothing
@@ -500,10 +500,10 @@ Partial Public Class SmartVueSceneConfigurator
         End If
 
         Select Case bindingInfo.Register.Value.Section
-            Case SmartVueRegisterSection.Local
+            Case SmartVueRegisterSection.StandardRegisters
                 Me.Resource.RegisterBindings.Remove(bindingInfo)
 
-            Case SmartVueRegisterSection.Shared
+            Case SmartVueRegisterSection.SharedRegisters
                 Me.Resource.Config.RegisterBindings.Remove(bindingInfo)
         End Select
     End Sub

@@ -592,7 +592,7 @@ Namespace UIPlatforms.ShortStack
                 Dim panel As Control = moduleControl.Controls.Item(String.Format("{0}{1}_{2}", CType(optionsProperty.Owner, ShortStackWirelessInputResource).CustomInputName.Value, "Configuration", "Panel"))
                 If panel IsNot Nothing Then
                     ' The panel is enabled only in TwoButton mode.
-                    panel.Enabled = (e.NewValue = EnOcean.RockerToggleMode.TwoButton)
+                    panel.Enabled = (e.NewValue = EnOcean.RockerToggleMode.Normal)
                 End If
             End If
         End Sub

@@ -375,7 +375,7 @@ Public Class DeviceUpdate
         m_Log.Trace("Verifying model type compatibility...")
 
         ' Extension firmware files skip the model-type check.
-        If m_FirmwareFile.ModelTemplate.Type <> DeviceTemplateType.Undefined Then
+        If m_FirmwareFile.ModelTemplate.Type <> DeviceTemplateType.None Then
             m_Log.Trace("OK (extension firmware file)")
             Return True
         End If
@@ -425,7 +425,7 @@ Public Class DeviceUpdate
         m_Log.Trace("Verifying product revision compatibility...")
 
         ' Extension firmware files also skip the revision check.
-        If m_FirmwareFile.ModelTemplate.Type <> DeviceTemplateType.Undefined Then
+        If m_FirmwareFile.ModelTemplate.Type <> DeviceTemplateType.None Then
             m_Log.Trace("OK (extension firmware file)")
             Return True
         End If
@@ -507,7 +507,7 @@ Public Class DeviceUpdate
                 m_CurrentUpgradeFirmwareResults.StatusDescription = "Device already up-to-date"
                 Return False
 
-            ElseIf m_FirmwareFile.ModelTemplate.Type = DeviceTemplateType.Undefined AndAlso
+            ElseIf m_FirmwareFile.ModelTemplate.Type = DeviceTemplateType.None AndAlso
                 Not m_CurrentUpgradeFirmwareResults.PreviousVersion Is Nothing AndAlso
                 m_CurrentUpgradeFirmwareResults.PreviousVersion.Major = 1 AndAlso
                 m_FirmwareFile.Version.Major = 2 Then

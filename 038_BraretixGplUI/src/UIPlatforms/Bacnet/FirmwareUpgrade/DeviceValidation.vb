@@ -140,7 +140,7 @@ Public Class DeviceValidation
                         m_UpdateInfo.DeviceStatus = UpgradeStatus.Failed
                         m_UpdateInfo.StatusDescription = "Firmware failed to download"
                     Else
-                        If m_FirmwareFile.ModelTemplate.Type = DeviceTemplateType.BoardTemplate Then
+                        If m_FirmwareFile.ModelTemplate.Type = DeviceTemplateType.Extension Then
                             m_UpdateInfo.AdditionnalInfo = "The " & m_FirmwareFile.ModelTemplate.ModelName & " upgrade file is stored on the " & m_UpdateInfo.DeviceName & "." & Environment.NewLine & _
                                 "Only when the " & m_FirmwareFile.ModelTemplate.ModelName & " is connected to the " & m_UpdateInfo.DeviceName & " is it upgraded with this file."
                             m_Log.Trace(m_UpdateInfo.AdditionnalInfo)
@@ -221,7 +221,7 @@ Public Class DeviceValidation
             Dim timeStartVersion = info.DateTimeEnded.AddSeconds(PlatformCfg.MaxFwUpgradeValidationTime)
             Dim additionalTimeForDelta As Integer = 0
 
-            If m_FirmwareFile.ModelTemplate.Type = DeviceTemplateType.DeviceTemplate Then
+            If m_FirmwareFile.ModelTemplate.Type = DeviceTemplateType.Device Then
                 'we add an additional delay (30 sec. per 300000 bytes of firmware file)
                 'to make sure that delta firmware file is applied when we start 
                 'validating the device 

@@ -200,7 +200,7 @@ Public Class FileSelection
                 ' Select Case True runs the first case whose condition holds. A template type
                 ' matching neither case skips the model check.
                 Select Case True
-                    Case m_FirmwareFile.ModelTemplate.Type = Gpl.Model.Platforms.Common.DeviceTemplates.DeviceTemplateType.OdmTemplate
+                    Case m_FirmwareFile.ModelTemplate.Type = Gpl.Model.Platforms.Common.DeviceTemplates.DeviceTemplateType.Device
                         ' This comparison ignores case.
                         If String.Compare(m_FirmwareFile.ModelType, modelId, True) <> 0 Then
                             UpdateStatusFault("Incompatible firmware with the current device", lblModelStatus)

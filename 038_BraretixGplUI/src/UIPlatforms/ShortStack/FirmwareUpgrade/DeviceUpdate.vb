@@ -365,7 +365,7 @@ Namespace UIPlatforms.ShortStack.FirmwareUpgrade
             m_Log.Trace("Verifying model type compatibility...")
 
             ' An extension firmware file has a valid template type and skips the model type check.
-            If (m_FirmwareFile.ModelTemplate.Type <> DeviceTemplateType.Invalid) Then
+            If (m_FirmwareFile.ModelTemplate.Type <> DeviceTemplateType.None) Then
                 m_Log.Trace("OK (extension firmware file)")
                 Return True
             End If
@@ -462,7 +462,7 @@ Namespace UIPlatforms.ShortStack.FirmwareUpgrade
 
             ' Only non-extension files are held to this rule. A device reading 1.x cannot take a
             ' 2.x file from this path. When the version was not read, the check passes.
-            If m_FirmwareFile.ModelTemplate.Type = DeviceTemplateType.Invalid AndAlso ((m_CurrentUpgradeFirmwareResults.PreviousVersion IsNot Nothing AndAlso m_CurrentUpgradeFirmwareResults.PreviousVersion.Major = 1) AndAlso (m_FirmwareFile.Version.Major = 2)) Then
+            If m_FirmwareFile.ModelTemplate.Type = DeviceTemplateType.None AndAlso ((m_CurrentUpgradeFirmwareResults.PreviousVersion IsNot Nothing AndAlso m_CurrentUpgradeFirmwareResults.PreviousVersion.Major = 1) AndAlso (m_FirmwareFile.Version.Major = 2)) Then
                 ' Update result object status
                 m_CurrentUpgradeFirmwareResults.DeviceStatus = UpgradeStatus.Failed
                 m_CurrentUpgradeFirmwareResults.StatusDescription = "Upgrade not allowed"

@@ -204,7 +204,7 @@ Public Class DeviceValidation
                         m_Log.Trace("Downloaded firmware version = {0} Last known device version = {1}", m_FirmwareFile.Version.ToString(), m_UpdateInfo.AfterUpgradeVersion.ToString())
                         m_UpdateInfo.DeviceStatus = UpgradeStatus.Failed
                         m_UpdateInfo.StatusDescription = "Firmware failed to download"
-                    ElseIf (m_FirmwareFile.ModelTemplate.Type = DeviceTemplateType.ShortstackSlaveDevice) Then
+                    ElseIf (m_FirmwareFile.ModelTemplate.Type = DeviceTemplateType.Extension) Then
                         'Note: BTL only processor always returns isUpgraded regardless if slave device was upgraded or not.
                         'Therefore we need to warn user that the upgrade going through BTL processor is not confirmed.
                         m_UpdateInfo.AdditionnalInfo = "The " & m_FirmwareFile.ModelTemplate.ModelName & " upgrade file is stored on the " & m_UpdateInfo.DeviceName & "." & Environment.NewLine & "Only when the " & m_FirmwareFile.ModelTemplate.ModelName & " is connected to the " & m_UpdateInfo.DeviceName & " is it upgraded with this file."
@@ -310,7 +310,7 @@ Public Class DeviceValidation
             ' the validation need to reach MaxFwUpgradeValidationTime before stopping the process
             Dim dtEndTime As DateTime = info.DateTimeEnded.AddSeconds(PlatformCfg.MaxFwUpgradeValidationTime)
 
-            If (m_FirmwareFile.ModelTemplate.Type = DeviceTemplateType.ShortstackHub) Then
+            If (m_FirmwareFile.ModelTemplate.Type = DeviceTemplateType.Device) Then
                 ' Only RFC hub models validating the file with CRC. Therefore the time depends on the file size
 
                 ' Wait extra 30 sec. per 300 KB of the updated file size

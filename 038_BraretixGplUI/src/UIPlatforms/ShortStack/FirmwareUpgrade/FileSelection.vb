@@ -195,7 +195,7 @@ Public Class FileSelection
 
                 ' Select Case True runs the first case whose condition is true.
                 Select Case True
-                    Case m_FirmwareFile.ModelTemplate.Type = DeviceTemplateType.Generic
+                    Case m_FirmwareFile.ModelTemplate.Type = DeviceTemplateType.Device
                         ' Generic template: a case-insensitive match on the file's own model type
                         ' comes first, then the file's list of compatible model types.
                         If String.Compare(m_FirmwareFile.ModelType, deviceModelType, True) = 0 Then
@@ -220,7 +220,7 @@ Public Class FileSelection
                             End If
                         End If
 
-                    Case m_FirmwareFile.ModelTemplate.Type = DeviceTemplateType.Specific
+                    Case m_FirmwareFile.ModelTemplate.Type = DeviceTemplateType.Extension
                         ' Specific template: the file decides whether this device model is
                         ' supported.
                         If m_FirmwareFile.IsSupportedForDownload(deviceModelType) Then

@@ -13,6 +13,7 @@ Public Enum UpgradeStatus
     Warning = 1
     Failed = 2
     AlreadyUpToDate = 3
+    Pending = 4
 End Enum
 
 End Namespace
