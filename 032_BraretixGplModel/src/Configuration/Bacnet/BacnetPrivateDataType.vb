@@ -7,5 +7,10 @@ Public Enum BacnetPrivateDataType
     ''' Makes the device rebuild its object list after its configuration files were written.
     ''' </summary>
     RebuildObjectList = 1
+    ''' <summary>
+    ''' Reads the firmware version (ASCII) of the component whose id is sent; the number is the
+    ''' ShortStack private transfer GetFirmwareVersion's.
+    ''' </summary>
+    Version = 8
 End Enum
 End Namespace

@@ -6,5 +6,7 @@ Namespace Configuration.ShortStack
         [Boolean]
         [Enum]
         [Numeric]
+        ''' <summary>A numeric value held in a signed byte (-128 to 127); the model's numeric resources report Numeric.</summary>
+        [Integer]
     End Enum
 End Namespace

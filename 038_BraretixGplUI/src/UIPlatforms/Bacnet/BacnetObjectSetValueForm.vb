@@ -101,6 +101,33 @@ Public Class BacnetObjectSetValueForm
     'Methods
 #Region "Methods"
 
+    ''' <summary>
+    ''' Shows the editor of the object's kind (binary, multistate, else analog) and the priority
+    ''' row only for points with a priority table, reads the present values from the device and
+    ''' binds the editors to them.
+    ''' </summary>
+    Private Sub BacnetObjectSetValueForm_Load(ByVal sender As Object, ByVal e As EventArgs)
+        Me.Text = m_FormName
+
+        Dim objectType As BacnetObjectType = m_ResourceToEdit.GetObjectType()
+        epeBinary.ProgrammerVisible = (objectType = BacnetObjectType.Binary)
+        epeMultiState.ProgrammerVisible = (objectType = BacnetObjectType.MultiState)
+        npeAnalog.ProgrammerVisible = Not (epeBinary.ProgrammerVisible OrElse epeMultiState.ProgrammerVisible)
+        npeWritePriority.ProgrammerVisible = m_ResourceToEdit.HasPriorityTable()
+
+        If epeBinary.ProgrammerVisible Then
+            BuildBinaryUI()
+        ElseIf epeMultiState.ProgrammerVisible Then
+            BuildMultiStateUI()
+        Else
+            BuildAnalogUI()
+        End If
+
+        ReadValueFromNetwork()
+        FlowLayoutPanel1.ObjectToBind = m_Parameters
+        AdjustFormHeight()
+    End Sub
+
     Private Sub BuildAnalogUI()
 
         If m_ResourceToEdit.Properties.Contains("ObjectUnit") Then

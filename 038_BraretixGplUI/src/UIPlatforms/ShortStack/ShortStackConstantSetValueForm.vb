@@ -152,7 +152,7 @@ Partial Public Class ShortStackConstantSetValueForm
         m_Parameters.BooleanValue.Value = CInt(constantResource.ReadValue(True))
         m_Parameters.BooleanValue.Save()
 
-      Case ModifiableValueType.Numeric, ModifiableValueType.Numeric
+      Case ModifiableValueType.Integer, ModifiableValueType.Numeric
         m_Parameters.NumericValue.Value = CSng(constantResource.ReadValue(True))
         m_Parameters.NumericValue.Save()
 
@@ -174,7 +174,7 @@ Partial Public Class ShortStackConstantSetValueForm
         End If
         resource.WriteValue(m_Parameters.BooleanValue.Value)
 
-      Case ModifiableValueType.Numeric, ModifiableValueType.Numeric
+      Case ModifiableValueType.Integer, ModifiableValueType.Numeric
         If forcingValue OrElse m_Parameters.NumericValue.HasChanged Then
           resource.WriteValue(m_Parameters.NumericValue.Value)
         End If

@@ -123,7 +123,7 @@ Partial Public Class ShortStackObjectSetValueForm
     Dim editor As PropertyEditor = Nothing
 
     Select Case modifiableValue.ValueType
-      Case ModifiableValueType.Numeric
+      Case ModifiableValueType.Integer
         ' Integer objects are limited to -128..127. Real objects take the full Single range.
         editor = EditorGenerator.GenerateEditorFromFormat(Application.ProjectManager.Project, Resource.ResourceFormat, -128, 127)
         editor.ObjectQuery = NameOf(ShortStackObjectSetValueParameters.NumericValue)
@@ -188,7 +188,7 @@ Partial Public Class ShortStackObjectSetValueForm
         m_Parameters.BooleanValue.Value = CInt(modifiableValue.Read(True))
         m_Parameters.BooleanValue.Save()
 
-      Case ModifiableValueType.Numeric, ModifiableValueType.Numeric
+      Case ModifiableValueType.Integer, ModifiableValueType.Numeric
         m_Parameters.NumericValue.Value = CSng(modifiableValue.Read(True))
         m_Parameters.NumericValue.Save()
 
@@ -228,7 +228,7 @@ Partial Public Class ShortStackObjectSetValueForm
         ' also rewrites the current value.
         networkVariable.Write(m_Parameters.BooleanValue.Value, m_Parameters.ValueMode.Value)
 
-      Case ModifiableValueType.Numeric, ModifiableValueType.Numeric
+      Case ModifiableValueType.Integer, ModifiableValueType.Numeric
         If forcingValue OrElse m_Parameters.NumericValue.HasChanged OrElse m_Parameters.ValueMode.HasChanged Then
           networkVariable.Write(m_Parameters.NumericValue.Value, m_Parameters.ValueMode.Value)
         End If

@@ -162,7 +162,7 @@ Namespace UIPlatforms.Bacnet.FirmwareUpgrade
 
             Try
                 Dim bacServ As Braretix.Network.Data.Bacnet.Services.IBacnetService = device.GetService(Of Braretix.Network.Data.Bacnet.Services.IBacnetService)()
-                versionBytes = bacServ.SendPrivateData(BacnetServiceType.Version, oids)
+                versionBytes = bacServ.SendPrivateData(Braretix.Gpl.Model.Configuration.Bacnet.BacnetPrivateDataType.Version, oids)
 
                 Dim version As New Version(System.Text.Encoding.ASCII.GetString(versionBytes))
 

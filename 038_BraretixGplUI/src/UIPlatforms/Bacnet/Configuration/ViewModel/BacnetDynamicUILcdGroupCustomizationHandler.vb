@@ -160,6 +160,13 @@ Namespace UIPlatforms.Bacnet.Configuration.ViewModel
         ''' </summary>
         ''' <remarks>Be sure to set the <see cref="DynamicUICustomizationHandler.DynamicUIControl"/>
         ''' reference to <see langword="Nothing"/> after unregistering events here.</remarks>
+        ''' <summary>
+        ''' The screen's shown properties changed: the editors are built again.
+        ''' </summary>
+        Private Sub OnVisibleChanged(ByVal sender As Object, ByVal e As EventArgs)
+            DynamicUIControl.BuildUI()
+        End Sub
+
         Public Overrides Sub Dispose()
             ' The screen handler is removed only while the dynamic UI control is still set.
             If Me.DynamicUIControl IsNot Nothing AndAlso Me.m_Resource IsNot Nothing Then RemoveHandler Me.m_Resource.ViewModelProppertiesChanged, AddressOf OnVisibleChanged

@@ -107,6 +107,22 @@ Partial Public Class BacnetHardwareOutputViewModelConfiguration
       End If
    End Sub
 
+   ''' <summary>
+   ''' Labels the minimum editor; the BACnet outputs have no hand-off-auto thresholds, so the label
+   ''' is always Minimum.
+   ''' </summary>
+   Private Sub UpdateMinimumPropertyEditorDisplayName(editor As PropertyEditor)
+      If editor IsNot Nothing Then
+         editor.PropertyName = "Minimum:"
+      End If
+   End Sub
+
+   Private Sub UpdateMaximumPropertyEditorDisplayName(editor As PropertyEditor)
+      If editor IsNot Nothing Then
+         editor.PropertyName = "Maximum:"
+      End If
+   End Sub
+
    Private Sub CreateFloatingResourceLink(editor As PropertyEditor)
       ' No link is shown when there is no floating resource.
       If Resource.GetFloatingResource IsNot Nothing Then

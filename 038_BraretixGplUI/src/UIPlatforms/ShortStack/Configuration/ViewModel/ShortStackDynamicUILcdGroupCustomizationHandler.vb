@@ -149,6 +149,13 @@ Namespace UIPlatforms.ShortStack.Configuration.ViewModel
             End If
         End Sub
 
+        ''' <summary>
+        ''' The screen's shown properties changed: the editors are built again.
+        ''' </summary>
+        Private Sub OnVisibleChanged(ByVal sender As Object, ByVal e As EventArgs)
+            DynamicUIControl.BuildUI()
+        End Sub
+
         Public Overrides Sub Dispose()
             If DynamicUIControl IsNot Nothing AndAlso m_Resource IsNot Nothing Then
                 RemoveHandler m_Resource.ViewModelProppertiesChanged, AddressOf OnVisibleChanged
