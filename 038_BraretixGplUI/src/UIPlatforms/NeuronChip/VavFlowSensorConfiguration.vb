@@ -170,8 +170,8 @@ Partial Public Class VavFlowSensorConfiguration
             m_HiPointCalibration = New Drf.ScalarTreeNode(Nothing, siDiffPressure, 0, 65535, 1, 0, 0)
             m_FlowCommand = New Drf.ScalarTreeNode(Nothing, siDiffPressure, 0, 65535, 1, 0, 0)
         ElseIf m_NvoAirFLow.Format.FormatName.Equals("UNVT_flow#SI_m3h") = True Then
-            m_FlowResource.NominalAirFlow.ChangeFormat(New TypeFormatInfo("UCPTnomAirFlow#SI_m3h",, CType(m_UIPlatform.Application.DevicePlatform.Device, Braretix.Network.Data.Lon.LonDevice).ProgramId))
-            m_FlowResource.KFactor.ChangeFormat(New TypeFormatInfo("UCPTkfactor#SI_m3h",, CType(m_UIPlatform.Application.DevicePlatform.Device, Braretix.Network.Data.Lon.LonDevice).ProgramId))
+            m_FlowResource.NominalAirFlow.ChangeFormat(New TypeFormatInfo("UCPTnomAirFlow#SI_m3h", CType(m_UIPlatform.Application.DevicePlatform.Device, Braretix.Network.Data.Lon.LonDevice).ProgramId))
+            m_FlowResource.KFactor.ChangeFormat(New TypeFormatInfo("UCPTkfactor#SI_m3h", CType(m_UIPlatform.Application.DevicePlatform.Device, Braretix.Network.Data.Lon.LonDevice).ProgramId))
 
             m_HiPointCalibration = New Drf.ScalarTreeNode(Nothing, siDiffPressure, 0, 235926, 1, 0, 0)
             m_FlowCommand = New Drf.ScalarTreeNode(Nothing, siDiffPressure, 0, 235926, 1, 0, 0)
