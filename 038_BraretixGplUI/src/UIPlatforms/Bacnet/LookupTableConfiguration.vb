@@ -200,8 +200,8 @@ Public Class LookupTableConfiguration
         ' Without an enum resource no rows are built.
         If (m_LookupTableMode = LookupTableMode.StateTextMode) Then
             utmActions.Visible = False
-            If Resource.EnumResource IsNot Nothing Then
-                numberOfValidRow = Resource.EnumResource.Members.Count
+            If Resource.Enumeration IsNot Nothing Then
+                numberOfValidRow = Resource.Enumeration.Members.Count
             Else
                 Return
             End If
@@ -261,7 +261,7 @@ Public Class LookupTableConfiguration
     Private Function CalculateNumberOfValidRow() As Integer
         If (m_LookupTableMode = LookupTableMode.StateTextMode) Then
             If Resource.IsEnumActive = True Then
-                Return Resource.EnumResource.Members.Count
+                Return Resource.Enumeration.Members.Count
             End If
         End If
 
@@ -344,7 +344,7 @@ Public Class LookupTableConfiguration
                     Else
                         stateTextBox.Location = New Point(j * 135 + 75, 2 + 22 * (m_PanelNumberOfRows - 1) - pepValues.VerticalScroll.Value)
                     End If
-                    stateTextBox.Text = Resource.EnumResource.Members(m_PanelNumberOfRows - 1).TextValue
+                    stateTextBox.Text = Resource.Enumeration.Members(m_PanelNumberOfRows - 1).TextValue
                     stateTextBox.ReadOnly = True
                     pepValues.Controls.Add(stateTextBox)
                 End If

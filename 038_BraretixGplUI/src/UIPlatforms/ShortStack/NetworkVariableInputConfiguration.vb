@@ -21,9 +21,9 @@ Public Class NetworkVariableInputConfiguration
         ' When the names differ both are shown, e.g. "Owner - Name (ProgName)"; otherwise the
         ' programmatic name appears once.
         If nvar.ProgrammaticName <> nvar.Name Then
-            ogbTimingConfiguration.Text = nvar.Owner.ProgrammaticName & " - " & nvar.Name & " (" & nvar.ProgrammaticName & ")"
+            ogbTimingConfiguration.Text = CType(nvar.Owner, Braretix.Network.Data.RootEntity).ProgrammaticName & " - " & nvar.Name & " (" & nvar.ProgrammaticName & ")"
         Else
-            ogbTimingConfiguration.Text = nvar.Owner.ProgrammaticName & " - " & nvar.ProgrammaticName
+            ogbTimingConfiguration.Text = CType(nvar.Owner, Braretix.Network.Data.RootEntity).ProgrammaticName & " - " & nvar.ProgrammaticName
         End If
 
         ' Matches the mode handling below, so the receive time starts editable only in None mode.
