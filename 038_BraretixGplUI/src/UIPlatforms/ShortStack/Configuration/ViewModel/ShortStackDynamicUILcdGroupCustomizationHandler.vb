@@ -197,7 +197,7 @@ Namespace UIPlatforms.ShortStack.Configuration.ViewModel
         End Sub
 
         Private Sub RefreshGroupTools(ByVal group As PropertyGroup)
-            Dim labeledPropertyGroupPanel = LabeledPropertyGroupPanel.FindLabeledPropertyGroupPanel(DynamicUIControl, group, True)
+            Dim labeledPropertyGroupPanel As LabeledPropertyGroupPanel = LabeledPropertyGroupPanel.FindLabeledPropertyGroupPanel(DynamicUIControl, group, True)
             ' The tree manager must be a ShortStackResourceConfigurationTreeManager or this cast
             ' throws.
             CType(DynamicUIControl.TreeManager, ShortStackResourceConfigurationTreeManager).NotifyGroupToolsRefreshRequested(New LabeledPropertyGroupPanelEventArgs(labeledPropertyGroupPanel))
