@@ -10,4 +10,12 @@ Partial Public Class BacnetDevice
 		Return GetDateTime()
 	End Function
 
+	''' <summary>
+	''' The device's time is taken from the server (a UTC time synchronization; the device applies
+	''' its own UTC offset), the current time in both cases.
+	''' </summary>
+	Private Sub IBacnetService_SynchronizeDateTime(useCurrentTime As Boolean) Implements IBacnetService.SynchronizeDateTime
+		SynchronizeDateTimeWithServer()
+	End Sub
+
 End Class

@@ -25,6 +25,11 @@ Public Interface IBacnetService
 
     Sub RefreshState()
 
+    ''' <summary>
+    ''' Synchronizes the device's date and time with the server's.
+    ''' </summary>
+    Sub SynchronizeDateTime(useCurrentTime As Boolean)
+
     Function GetDateTime() As Date
 
     ''' <summary>

@@ -431,6 +431,16 @@ namespace Braretix.Network.Data.Rest.Services.V2.Bacnet
             return new System.DateTime(day.Year, day.Month, day.Day, time.Hour, time.Minute, time.Second);
         }
 
+        /// <summary>
+        /// Writes the host's current time and date to the device, as the v1 service does.
+        /// </summary>
+        public void SynchronizeDateTime(bool useCurrentTime)
+        {
+            var now = System.DateTime.Now;
+            WriteObjectProperty(DeviceObject.ObjectIdentifier, PropertyIdentifier.LocalTime, TimeInfo.FromSystemDate(now));
+            WriteObjectProperty(DeviceObject.ObjectIdentifier, PropertyIdentifier.LocalDate, DateInfo.FromSystemDate(now));
+        }
+
         public void Reinitialize(ReinitializationState state, string password) { throw new NotSupportedException("Reinitialization is not offered by the REST API v2."); }
         #endregion
     }
