@@ -9,4 +9,6 @@ Public Enum ErrorClass
     Security = 4
     Services = 5
     Vt = 6
+    ''' <summary>The first proprietary error class (BACnet leaves 64 and above to vendors).</summary>
+    CustomError = 64
 End Enum

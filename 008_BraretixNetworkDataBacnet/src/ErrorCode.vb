@@ -148,4 +148,6 @@ Public Enum ErrorCode
     VtSessionTerminationFailure = 39
     WriteAccessDenied = 40
     WriteBdtFailed = 116
+    ''' <summary>The first proprietary error code (BACnet leaves 256 and above to vendors).</summary>
+    Custom1 = 256
 End Enum
