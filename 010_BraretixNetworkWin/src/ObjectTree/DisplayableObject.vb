@@ -9,6 +9,7 @@ Namespace ObjectTree
 Public MustInherit Class DisplayableObject
   Implements IDisplayableObject
   Implements ISupportsValidation
+  Implements IImageAttributesProvider
 
   Private m_Parent As IDisplayableObject
   Private m_Actions As PowerList(Of DisplayableObjectAction)
@@ -193,5 +194,25 @@ Public MustInherit Class DisplayableObject
       CType(CurrentDisplayControl, ISupportsValidation).Validate()
     End If
   End Sub
+
+#Region " Image attributes "
+  Private m_ImageAttributes As New DisplayableObjectImageAttributeCollection
+
+  ''' <summary>
+  ''' Images that may stand beside the object in the tree; each attribute decides for the object
+  ''' whether its image shows.
+  ''' </summary>
+  Public ReadOnly Property ImageAttributes As DisplayableObjectImageAttributeCollection
+    Get
+      Return m_ImageAttributes
+    End Get
+  End Property
+
+  Private ReadOnly Property IImageAttributesProvider_Images As IEnumerable(Of Image) Implements IImageAttributesProvider.Images
+    Get
+      Return (From attribute In m_ImageAttributes Where attribute.ShouldDisplayImage(Me) Select attribute.Image).ToList()
+    End Get
+  End Property
+#End Region
 End Class
 End Namespace

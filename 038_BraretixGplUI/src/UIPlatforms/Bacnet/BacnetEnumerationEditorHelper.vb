@@ -128,8 +128,8 @@ Public Class BacnetEnumerationEditorHelper
         Dim currentFormat As PortFormat
         ' Only a model BooleanFormat is handed to the dialog as the starting format; any other
         ' format opens it empty.
-        If TypeOf m_Resource.ResourceFormat Is Braretix.Gpl.Model.Shapes.Blocks.BooleanFormat Then
-            currentFormat = CType(m_Resource.ResourceFormat, Braretix.Gpl.Model.Shapes.Blocks.BooleanFormat)
+        If TypeOf CType(m_Resource, ResourceUsageInfo).ResourceFormat Is Braretix.Gpl.Model.Shapes.Blocks.BooleanFormat Then
+            currentFormat = CType(CType(m_Resource, ResourceUsageInfo).ResourceFormat, Braretix.Gpl.Model.Shapes.Blocks.BooleanFormat)
         Else
             currentFormat = Nothing
         End If
@@ -144,7 +144,7 @@ Public Class BacnetEnumerationEditorHelper
             formatBuilder.FormatTypes = formatTypes
             formatBuilder.Format = currentFormat
             If formatBuilder.ShowDialog() = System.Windows.Forms.DialogResult.OK Then
-                m_Resource.ResourceFormat = formatBuilder.Format
+                CType(m_Resource, ResourceUsageInfo).ResourceFormat = formatBuilder.Format
 
                 'add enums if necessary, and reconfigure
                 Dim binaryResource As StateTextResource = CType(m_Application.projectmanager.Project.ResourceManager.CreateInactiveResource(GetType(StateTextResource), 0), StateTextResource)
