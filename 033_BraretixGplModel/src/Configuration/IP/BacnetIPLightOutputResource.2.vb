@@ -207,7 +207,7 @@ Namespace Configuration.IP
                 Me.CovPeriod.AddAttribute(New System.ComponentModel.BrowsableAttribute(True), True)
                 'Cov increment (aka manual dimming) & object unit
                 'Special case, see [60206]
-                If (OutputType.Value = LightAndSunblindOutputType.Dimmable OrElse OutputType.Value = LightAndSunblindOutputType.PowerOnOff) Then
+                If (OutputType.Value = LightAndSunblindOutputType.LightDimming0_10V OrElse OutputType.Value = LightAndSunblindOutputType.LightDALI) Then
                     'So IP lighting resource is ANALOG object
                     Me.CovIncrement.AddAttribute(New System.ComponentModel.BrowsableAttribute(True), True)
                     ' Every non-OnOff type is an analog object (see ObjectType), but only Dimmable
@@ -263,7 +263,7 @@ Namespace Configuration.IP
             Dim outputType = Me.OutputType.Value
 
             'Analog or binary
-            If outputType <> LightAndSunblindOutputType.OnOff Then
+            If outputType <> LightAndSunblindOutputType.Light230V Then
                 'Check type
                 If Not TypeOf Me.AlarmProperty.Value Is BacnetIPAnalogAlarm Then
                     Me.AlarmProperty.Value = New BacnetIPAnalogAlarm
@@ -423,7 +423,7 @@ Namespace Configuration.IP
             Get
                 ' Both types are listed because ObjectType switches between binary and analog with
                 ' OutputType.
-                Return {Braretix.Network.Data.Bacnet.ObjectType.OBJECT_BINARY_OUTPUT, Braretix.Network.Data.Bacnet.ObjectType.OBJECT_ANALOG_OUTPUT}
+                Return {Braretix.Network.Data.Bacnet.ObjectType.BinaryOutput, Braretix.Network.Data.Bacnet.ObjectType.AnalogOutput}
             End Get
         End Property
 
@@ -434,10 +434,10 @@ Namespace Configuration.IP
             Get
                 ' Only OnOff maps to a binary output. Dimmable, PowerOnOff and every other type
                 ' map to analog.
-                If OutputType.Value = LightAndSunblindOutputType.OnOff Then
-                    Return Braretix.Network.Data.Bacnet.ObjectType.OBJECT_BINARY_OUTPUT
+                If OutputType.Value = LightAndSunblindOutputType.Light230V Then
+                    Return Braretix.Network.Data.Bacnet.ObjectType.BinaryOutput
                 Else
-                    Return Braretix.Network.Data.Bacnet.ObjectType.OBJECT_ANALOG_OUTPUT
+                    Return Braretix.Network.Data.Bacnet.ObjectType.AnalogOutput
                 End If
             End Get
         End Property
@@ -449,7 +449,7 @@ Namespace Configuration.IP
         Protected Overrides Sub InternalSave()
             MyBase.InternalSave()
             'Object present
-            If ObjectType = Bacnet.ObjectType.OBJECT_BINARY_OUTPUT Then
+            If ObjectType = Network.Data.Bacnet.ObjectType.BinaryOutput Then
                 ' The binary format depends only on the object type. The unit is ignored for OnOff
                 ' outputs.
                 Me.ResourceFormat = New BooleanFormat("ON", "OFF")

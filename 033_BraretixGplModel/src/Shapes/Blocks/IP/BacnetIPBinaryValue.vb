@@ -24,7 +24,7 @@ Namespace Shapes.Blocks.IP
             If Me.Document IsNot Nothing AndAlso Me.IndexProperty.Resource IsNot Nothing Then
                Return CType(Me.IndexProperty.Resource, BacnetIPBinaryValueResource).GetDefaultNameToDisplay()
             Else
-               Return ConfigurationShapeManager.GetResourceDisplayName(GetType(BacnetIPBinaryValueResource))
+               Return Configuration.ResourceManager.GetResourceDisplayName(GetType(BacnetIPBinaryValueResource))
             End If
          End Get
       End Property
@@ -101,7 +101,7 @@ Namespace Shapes.Blocks.IP
 
          DirectCast(OutOutput, Port).Format = New BooleanFormat()
          DirectCast(InAlarmOutput, Port).Format = New BooleanFormat()
-         DirectCast(ElapsedActiveTimeOutput, Port).Format = New EngineeringUnitsFormat(UnitsManager.GetUnit(EngineeringUnits.SecondsElapsed))
+         DirectCast(ElapsedActiveTimeOutput, Port).Format = New EngineeringUnitsFormat(UnitsManager.GetUnit(EngineeringUnits.Seconds))
       End Sub
 
       Protected Sub New(ByVal info As System.Runtime.Serialization.SerializationInfo, ByVal context As System.Runtime.Serialization.StreamingContext)

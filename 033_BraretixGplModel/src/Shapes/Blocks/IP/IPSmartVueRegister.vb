@@ -44,7 +44,7 @@ Namespace Shapes.Blocks.IP
 							' block's Index is. Any other section, an unknown register name, or a
 							' missing resource manager or scene falls through to the numbered name
 							' below.
-							If (reg IsNot Nothing) AndAlso (reg.Section = SmartVueRegisterSection.Global) Then
+							If (reg IsNot Nothing) AndAlso (reg.Section = SmartVueRegisterSection.SharedRegisters) Then
 								ret = "Global ComSensor Value"
 								Return ret
 							End If
@@ -74,7 +74,7 @@ Namespace Shapes.Blocks.IP
 		''' <returns>A <see cref="BlockCategory"/> enumerated value representing the category of this Block.</returns>
 		Public Overrides ReadOnly Property Category() As BlockCategory
 			Get
-				Return BlockCategory.SmartVue
+				Return BlockCategory.SmartSensor
 			End Get
 		End Property
 
@@ -433,7 +433,7 @@ Namespace Shapes.Blocks.IP
 		''' <returns>A <see cref="BlockCategory"/> enumerated value representing the category of this Block.</returns>
 		Public Overrides ReadOnly Property Category() As BlockCategory
 			Get
-				Return BlockCategory.SmartVue
+				Return BlockCategory.SmartSensor
 			End Get
 		End Property
 
