@@ -62,7 +62,7 @@ Public Class BacnetIPObjectReferenceXmlReader
                         ' Relies on UseLocalDevice already holding its value when
                         ' ObjectInstance is read. A local device reference is then forced to
                         ' 4194303, the largest instance number, whatever the file held.
-                        If ObjectToRead.UseLocalDevice.Value AndAlso ObjectToRead.ObjectType.Value = ObjectType.BACNET_OBJECT_TYPE_DEVICE Then
+                        If ObjectToRead.UseLocalDevice.Value AndAlso ObjectToRead.ObjectType.Value = ObjectType.Device Then
                             ObjectToRead.ObjectInstance.Value = 4194303
                         End If
                     End If

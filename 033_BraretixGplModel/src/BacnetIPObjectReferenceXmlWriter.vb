@@ -34,7 +34,7 @@ Public Class BacnetIPObjectReferenceXmlWriter
             ' for example "BACNET_OBJECT_TYPE_DEVICE,4194303". The ObjectInstance branch below
             ' writes nothing, so the element is not written twice.
             Dim objinst As Integer = ObjectToWrite.ObjectInstance.Value
-            If ObjectToWrite.UseLocalDevice.Value AndAlso ObjectToWrite.ObjectType.Value = ObjectType.BACNET_OBJECT_TYPE_DEVICE Then
+            If ObjectToWrite.UseLocalDevice.Value AndAlso ObjectToWrite.ObjectType.Value = ObjectType.Device Then
                 objinst = 4194303
             End If
             XmlTools.WriteElementValueFromPath(node, XmlAttributeResolver.GetXmlPropertyName(ObjectToWrite.ObjectInstance), String.Format("{0},{1}", ObjectToWrite.ObjectType.Value.ToString, objinst.ToString))

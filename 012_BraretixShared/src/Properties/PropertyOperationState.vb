@@ -67,6 +67,8 @@ Namespace Properties
     Frozen
     Reconfigure
     None
+    Designer
+    Validity
   End Enum
 #End Region
 

@@ -9,5 +9,6 @@ Public Enum SynchronizationParameterOption
     RequiresNetworkAccess = 2 ^ 0
     RequiresSavingProject = 2 ^ 1
 
+    Standard = 2 ^ 2
 End Enum
 End Namespace

@@ -423,7 +423,7 @@ Namespace Configuration.Bacnet
       Next
     End Sub
 
-    Public Overrides Sub ResetConfiguration()
+    Public Overrides Sub ResetConfiguration() Implements ISmartVueSceneConfigurationResource.ResetConfiguration
       m_SceneManager.ResetToDefault()
       m_RegisterBindings.Clear()
       For Each moduleRelation In GetRelationsAsTarget()

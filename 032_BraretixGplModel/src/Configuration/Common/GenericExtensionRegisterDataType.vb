@@ -13,5 +13,6 @@ Namespace Configuration.Common
         [UByte] = 6
         [Bit] = 7
         [Update] = 8
+        BitfieldExtended = 9
     End Enum
 End Namespace

@@ -33,5 +33,7 @@ Namespace Configuration.Common
         Function GetTimeFormat() As SmartVueTimeFormat
 
         Function GetModuleResourceType() As Type
+
+        Sub ResetConfiguration()
     End Interface
 End Namespace

@@ -11,5 +11,11 @@ Namespace Configuration.Common
         ImageOnly
         <Description("Show text only")>
         TextOnly
+        <Description("Classic")>
+        Classic = 3
+        <Description("Text left, image right")>
+        TextLeftImageRight = 4
+        <Description("Custom")>
+        Custom = 5
     End Enum
 End Namespace

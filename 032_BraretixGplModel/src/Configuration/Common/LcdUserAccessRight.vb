@@ -16,5 +16,11 @@ Namespace Configuration.Common
 
         <Description("Administrator")>
         Administrator
+        <Description("Read Only 1")>
+        ReadOnly1 = 4
+        <Description("Programmer")>
+        Programmer = 5
+        <Description("Admin")>
+        Admin = 6
     End Enum
 End Namespace

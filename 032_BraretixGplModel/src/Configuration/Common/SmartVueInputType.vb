@@ -16,5 +16,13 @@ Namespace Configuration.Common
 
         <Description("Motion")>
         Motion
+        <Description("Light")>
+        Light = 4
+        <Description("OnOff")>
+        OnOff = 5
+        <Description("LightFlow")>
+        LightFlow = 6
+        <Description("Sensor Input")>
+        Sensor_Input = 7
     End Enum
 End Namespace

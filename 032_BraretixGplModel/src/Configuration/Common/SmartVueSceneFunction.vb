@@ -97,5 +97,11 @@ Namespace Configuration.Common
 		<Description("Clock Icons")>
 		<SmartVueSceneFunctionTypeAttribute(SmartVueSceneFunctionType.Edit)>
 		SelectClockIconGroup = 27
+		<Description("Write Register")>
+		WriteRegister = 28
+		<Description("Read Register")>
+		ReadRegister = 29
+		<Description("Clear Motion")>
+		ClearMotion = 30
 	End Enum
 End Namespace

@@ -23,5 +23,8 @@ Namespace Configuration.Common
 		DisplayCO2
 		CalibrateCO2
 		AdjustMotionSensitivity
+		Welcome
+		Discharge
+		Purge
 	End Enum
 End Namespace

@@ -711,7 +711,7 @@ Namespace Configuration.ShortStack
         ''' <summary>
         ''' Resets this resource to its original state.
         ''' </summary>
-        Public Overrides Sub ResetConfiguration()
+        Public Overrides Sub ResetConfiguration() Implements ISmartVueSceneConfigurationResource.ResetConfiguration
 
             'Reset scenes
             Me.m_SceneManager.ResetToDefault()

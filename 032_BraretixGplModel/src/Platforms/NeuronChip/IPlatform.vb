@@ -285,6 +285,8 @@ Namespace Platforms.Common.DeviceTemplates
 
   Public Enum DeviceFileComponentFormatParameter
     Index = 1
+    ResourceNumber = 2
+    InstanceId = 3
   End Enum
 
   Public Interface ISupportsDeviceTemplate

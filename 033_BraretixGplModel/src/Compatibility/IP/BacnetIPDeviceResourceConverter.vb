@@ -104,8 +104,8 @@ Namespace Compatibility.IP
                     ' Recipients and RecipientNames are appended as a pair, so element i of one
                     ' belongs to element i of the other. The reverse conversion depends on this
                     ' pairing.
-                    toResource.Recipients.AddElement(toRecipient)
-                    toResource.RecipientNames.AddElement(toRecipientName)
+                    toResource.Recipients.Add(toRecipient)
+                    toResource.RecipientNames.Add(toRecipientName)
                 Next
                 For Each fromRecipient As BacnetIPRecipient In fromUtcRecipients
                     Dim toRecipient = New BacnetRecipientProperty(Nothing, String.Empty)
@@ -114,8 +114,8 @@ Namespace Compatibility.IP
                     }
                     BacnetIPRecipientConversionHelper.CopyRecipientPropertiesToBacnet(fromRecipient, toRecipient)
                     ' The UTC list keeps the same pairing with UtcRecipientNames.
-                    toResource.UtcRecipients.AddElement(toRecipient)
-                    toResource.UtcRecipientNames.AddElement(toRecipientName)
+                    toResource.UtcRecipients.Add(toRecipient)
+                    toResource.UtcRecipientNames.Add(toRecipientName)
                 Next
 
             Catch ex As Exception

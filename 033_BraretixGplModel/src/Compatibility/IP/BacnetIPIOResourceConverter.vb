@@ -457,7 +457,7 @@ Public Class BacnetIPIOResourceConverter
   Public Function ConvertHardwareInputFromBacnet(ByVal fromResource As BacnetHardwareInputResource, ByVal project As Project, ByVal platform As Platform) As BacnetIPHardwareInputResource
     ' An input with no signal interpretation gets no IP counterpart; Nothing is returned before
     ' any module is looked up or created.
-    If fromResource.SignalInterpretation.Value = Bacnet.InputSignalInterpretation.None Then
+    If fromResource.SignalInterpretation.Value = Bacnet.InputSignalInterpretation.Disconnected Then
       Return Nothing
     End If
 
@@ -509,7 +509,7 @@ Public Class BacnetIPIOResourceConverter
     ' This runs after the loop so it replaces whatever was copied for SignalType and the limits.
     ' An active fast-pulse input becomes a resistance input with fast pulse off and limits from 0
     ' to the maximum for that signal type.
-    If fromResource.SignalInterpretation.Value = Bacnet.InputSignalInterpretation.FastPulse AndAlso fromResource.FastPulseActive.Value Then
+    If fromResource.SignalInterpretation.Value = Bacnet.InputSignalInterpretation.Pulse AndAlso fromResource.FastPulseActive.Value Then
       toResource.FastPulseActive.Value = False
       toResource.SignalType.Value = BacnetIPInputSignalType.Resistance
       toResource.SignalLowLimit.Value = 0
@@ -530,7 +530,7 @@ Public Class BacnetIPIOResourceConverter
   ''' <returns>The converted resource</returns>
   Public Function ConvertHardwareOutputFromBacnet(ByVal fromResource As BacnetHardwareOutputResource, ByVal project As Project, ByVal platform As Platform) As BacnetIPHardwareOutputResource
     ' An output with no signal type is skipped and no module is created for it.
-    If fromResource.SignalType.Value = Bacnet.OutputSignalType.None Then
+    If fromResource.SignalType.Value = Bacnet.OutputSignalType.Unassigned Then
       Return Nothing
     End If
 
@@ -551,7 +551,7 @@ Public Class BacnetIPIOResourceConverter
             End If
           Case "SignalType"
             ' Relay becomes Unassigned on the IP side; every other signal type is copied by name.
-            If fromResource.SignalType.Value = Bacnet.OutputSignalType.Relay Then
+            If fromResource.SignalType.Value = Bacnet.OutputSignalType.Digital Then
               toResource.SignalType.Value = BacnetIPOutputSignalType.Unassigned
             Else
               CopyResourceProperty(fromResource, toResource, prop.Name)
@@ -634,7 +634,7 @@ Public Class BacnetIPIOResourceConverter
       toResource = DirectCast(project.ResourceManager.CreateInactiveResource(GetType(BacnetIPFloatingOutputResource), nIndex), BacnetIPFloatingOutputResource)
 
       ' The module is recorded as provider of the new floating output.
-      project.ResourceManager.AddRelation(mod1, toResource, ResourceRelationshipType.Provider)
+      project.ResourceManager.AddRelation(mod1, toResource, ResourceRelationshipType.SingleOwnership)
 
       ' A pair member is set only when its output lies on the chosen module; one on another module
       ' leaves the target's default in place. With the close output on module 1 and the open
@@ -698,7 +698,7 @@ Public Class BacnetIPIOResourceConverter
   ''' <returns>The converted resource</returns>
   Public Function ConvertHardwareInputFromShortStack(ByVal fromResource As ShortStackHardwareInputResource, ByVal project As Project, ByVal platform As Platform) As BacnetIPHardwareInputResource
     ' Same skip rule as the BACnet input: no signal interpretation gives Nothing.
-    If fromResource.SignalInterpretation.Value = ShortStack.InputSignalInterpretation.None Then
+    If fromResource.SignalInterpretation.Value = ShortStack.InputSignalInterpretation.Disconnected Then
       Return Nothing
     End If
 
@@ -750,7 +750,7 @@ Public Class BacnetIPIOResourceConverter
 
     ' Same fast-pulse override as ConvertHardwareInputFromBacnet, after the loop for the same
     ' reason.
-    If fromResource.SignalInterpretation.Value = ShortStack.InputSignalInterpretation.FastPulse AndAlso fromResource.FastPulseActive.Value Then
+    If fromResource.SignalInterpretation.Value = ShortStack.InputSignalInterpretation.Pulse AndAlso fromResource.FastPulseActive.Value Then
       toResource.FastPulseActive.Value = False
       toResource.SignalType.Value = BacnetIPInputSignalType.Resistance
       toResource.SignalLowLimit.Value = 0
@@ -771,7 +771,7 @@ Public Class BacnetIPIOResourceConverter
   ''' <returns>The converted resource</returns>
   Public Function ConvertHardwareOutputFromShortStack(ByVal fromResource As ShortStackHardwareOutputResource, ByVal project As Project, ByVal platform As Platform) As BacnetIPHardwareOutputResource
     ' An output with no signal type is skipped without creating a module.
-    If fromResource.SignalType.Value = ShortStack.OutputSignalType.None Then
+    If fromResource.SignalType.Value = ShortStack.OutputSignalType.Unassigned Then
       Return Nothing
     End If
 
@@ -794,7 +794,7 @@ Public Class BacnetIPIOResourceConverter
         Select Case prop.Name
           Case "SignalType"
             ' Relay becomes Unassigned; other signal types are copied by name.
-            If fromResource.SignalType.Value = ShortStack.OutputSignalType.Relay Then
+            If fromResource.SignalType.Value = ShortStack.OutputSignalType.Digital Then
               toResource.SignalType.Value = BacnetIPOutputSignalType.Unassigned
             Else
               CopyResourceProperty(fromResource, toResource, prop.Name)
@@ -863,7 +863,7 @@ Public Class BacnetIPIOResourceConverter
       End If
       toResource = DirectCast(project.ResourceManager.CreateInactiveResource(GetType(BacnetIPFloatingOutputResource), nIndex), BacnetIPFloatingOutputResource)
 
-      project.ResourceManager.AddRelation(mod1, toResource, ResourceRelationshipType.Provider)
+      project.ResourceManager.AddRelation(mod1, toResource, ResourceRelationshipType.SingleOwnership)
 
       If oModuleIndex <> -1 AndAlso oModuleResourceOffset = mod1.Index Then
         toResource.OpenOutput.Value = oModuleIndex

@@ -91,8 +91,8 @@ Namespace Compatibility.IP
         Private Sub ConfigureNetworkValueHasReadToBacnet(fromResource As Configuration.IP.BacnetIPNetworkValueResource, toResource As Configuration.Bacnet.BacnetExternalPointResource)
             Dim bacnetService As IBacnetService = DirectCast(toResource.DevicePlatform.Device, INetworkObject).GetService(Of IBacnetService)()
 
-            toResource.NetworkPointMode.Value = Configuration.Bacnet.ExternalPointMode.HasRead
-            toResource.BindingType.Value = Configuration.Bacnet.ExternalPointBindingType.CommandablePoint
+            toResource.NetworkPointMode.Value = Configuration.Bacnet.ExternalPointMode.Reader
+            toResource.BindingType.Value = Configuration.Bacnet.ExternalPointBindingType.BACnetPointValue
 
             ' A local-device source takes this controller's own device instance from its BACnet
             ' service instead of the stored target device.
@@ -112,9 +112,9 @@ Namespace Compatibility.IP
             ' ServiceTime. Units are set before each value, as in the source pair.
             If fromResource.ReadMethod.Value = Configuration.IP.BacnetIPNetworkValueReadMethod.SubscribeCOV Then
                 If fromResource.ConfirmedCov.Value Then
-                    toResource.AccessType.Value = Configuration.Bacnet.ExternalPointAccessType.ConfirmedCov
+                    toResource.AccessType.Value = Configuration.Bacnet.ExternalPointAccessType.ConfirmedCOVSubscription
                 Else
-                    toResource.AccessType.Value = Configuration.Bacnet.ExternalPointAccessType.UnconfirmedCov
+                    toResource.AccessType.Value = Configuration.Bacnet.ExternalPointAccessType.UnconfirmedCOVSubscription
                 End If
 
                 toResource.PollTime.SetBaseUnits(fromResource.MaxReceiveTime.BaseUnits)
@@ -123,7 +123,7 @@ Namespace Compatibility.IP
                 toResource.ServiceTime.SetBaseUnits(fromResource.CovSubscriptionTime.BaseUnits)
                 toResource.ServiceTime.BaseValue = fromResource.CovSubscriptionTime.BaseValue
             ElseIf fromResource.ReadMethod.Value = Configuration.IP.BacnetIPNetworkValueReadMethod.ReceiveBroadcast Then
-                toResource.AccessType.Value = Configuration.Bacnet.ExternalPointAccessType.ReceiveBroadcast
+                toResource.AccessType.Value = Configuration.Bacnet.ExternalPointAccessType.ReceiveBroadcastCOV
                 ' UseAnyDevices is mapped to the current device, which overwrites the device ID
                 ' set above.
                 If fromResource.UseAnyDevices.Value Then
@@ -131,7 +131,7 @@ Namespace Compatibility.IP
                     toResource.DeviceID.Value = bacnetService.DeviceInstance
                 End If
             Else ' Poll
-                toResource.AccessType.Value = Configuration.Bacnet.ExternalPointAccessType.Poll
+                toResource.AccessType.Value = Configuration.Bacnet.ExternalPointAccessType.ReadProperty
                 toResource.PollTime.SetBaseUnits(fromResource.UpdateInterval.BaseUnits)
                 toResource.PollTime.BaseValue = fromResource.UpdateInterval.BaseValue
             End If
@@ -140,7 +140,7 @@ Namespace Compatibility.IP
 
             ' Add default behavior for Direction
             If fromResource.IsUsingLocalDevice AndAlso fromResource.Direction = Configuration.IP.BacnetIPNetworkValueDirection.Read Then
-                toResource.AccessType.Value = Configuration.Bacnet.ExternalPointAccessType.Poll
+                toResource.AccessType.Value = Configuration.Bacnet.ExternalPointAccessType.ReadProperty
                 toResource.PollTime.BaseValue = 5
             End If
         End Sub
@@ -148,11 +148,11 @@ Namespace Compatibility.IP
         Private Sub ConfigureNetworkValueHasWriteToBacnet(fromResource As Configuration.IP.BacnetIPNetworkValueResource, toResource As Configuration.Bacnet.BacnetExternalPointResource)
             Dim bacnetService As IBacnetService = DirectCast(toResource.DevicePlatform.Device, INetworkObject).GetService(Of IBacnetService)()
 
-            toResource.NetworkPointMode.Value = Configuration.Bacnet.ExternalPointMode.HasWrite
-            toResource.BindingType.Value = Configuration.Bacnet.ExternalPointBindingType.CommandablePoint
+            toResource.NetworkPointMode.Value = Configuration.Bacnet.ExternalPointMode.Writer
+            toResource.BindingType.Value = Configuration.Bacnet.ExternalPointBindingType.BACnetPointValue
             ' Every write-mode source becomes a plain Write access, whichever write operation it
             ' used.
-            toResource.AccessType.Value = Configuration.Bacnet.ExternalPointAccessType.Write
+            toResource.AccessType.Value = Configuration.Bacnet.ExternalPointAccessType.WriteProperty
 
             If fromResource.IsUsingLocalDevice Then
                 toResource.UseCurrentDevice.Value = True
@@ -182,7 +182,7 @@ Namespace Compatibility.IP
         Public Function ConvertNetworkValueFromBacnet(fromResource As Configuration.Bacnet.BacnetExternalPointResource, project As Project, platform As Platform) As Configuration.IP.BacnetIPNetworkValueResource
             ' A point with no binding is not converted. The caller gets Nothing and no resource is
             ' created.
-            If fromResource.BindingType.Value = Configuration.Bacnet.ExternalPointBindingType.None Then
+            If fromResource.BindingType.Value = Configuration.Bacnet.ExternalPointBindingType.Unassigned Then
                 Return Nothing
             End If
 
@@ -222,11 +222,11 @@ Namespace Compatibility.IP
         ''' </summary>
         Private Function IsConfiguredHasRead(resource As Configuration.Bacnet.BacnetExternalPointResource) As Boolean
             Select Case resource.AccessType.Value
-                Case Configuration.Bacnet.ExternalPointAccessType.Read,
-                     Configuration.Bacnet.ExternalPointAccessType.Poll,
-                     Configuration.Bacnet.ExternalPointAccessType.ConfirmedCov,
-                     Configuration.Bacnet.ExternalPointAccessType.UnconfirmedCov,
-                     Configuration.Bacnet.ExternalPointAccessType.ReceiveBroadcast
+                Case Configuration.Bacnet.ExternalPointAccessType.ReadPropertyMultiple,
+                     Configuration.Bacnet.ExternalPointAccessType.ReadProperty,
+                     Configuration.Bacnet.ExternalPointAccessType.ConfirmedCOVSubscription,
+                     Configuration.Bacnet.ExternalPointAccessType.UnconfirmedCOVSubscription,
+                     Configuration.Bacnet.ExternalPointAccessType.ReceiveBroadcastCOV
                     Return True
                 Case Else
                     Return False
@@ -244,13 +244,13 @@ Namespace Compatibility.IP
             ' Current-device reads become ReadLocalProperty and return early, skipping timing and
             ' the default value. Receive-broadcast is excluded so it takes the remote path and
             ' keeps its broadcast settings.
-            If fromResource.UseCurrentDevice.Value AndAlso fromResource.AccessType.Value <> Configuration.Bacnet.ExternalPointAccessType.ReceiveBroadcast Then
+            If fromResource.UseCurrentDevice.Value AndAlso fromResource.AccessType.Value <> Configuration.Bacnet.ExternalPointAccessType.ReceiveBroadcastCOV Then
                 toResource.Operation.Value = Configuration.IP.BacnetIPNetworkValueOperation.ReadLocalProperty
                 Return
             Else
                 toResource.Operation.Value = Configuration.IP.BacnetIPNetworkValueOperation.ReadRemoteProperty
 
-                If fromResource.AccessType.Value = Configuration.Bacnet.ExternalPointAccessType.Read OrElse fromResource.AccessType.Value = Configuration.Bacnet.ExternalPointAccessType.Poll Then
+                If fromResource.AccessType.Value = Configuration.Bacnet.ExternalPointAccessType.ReadPropertyMultiple OrElse fromResource.AccessType.Value = Configuration.Bacnet.ExternalPointAccessType.ReadProperty Then
                     ' A Read or Poll of PresentValue is turned into a confirmed COV subscription.
                     ' Other properties stay polled. In both cases PollTime goes to UpdateInterval.
                     If fromResource.PropertyID.Value = PropertyIdentifier.PresentValue Then
@@ -262,15 +262,15 @@ Namespace Compatibility.IP
 
                     toResource.UpdateInterval.SetBaseUnits(fromResource.PollTime.BaseUnits)
                     toResource.UpdateInterval.BaseValue = fromResource.PollTime.BaseValue
-                ElseIf fromResource.AccessType.Value = Configuration.Bacnet.ExternalPointAccessType.ConfirmedCov OrElse fromResource.AccessType.Value = Configuration.Bacnet.ExternalPointAccessType.UnconfirmedCov Then
+                ElseIf fromResource.AccessType.Value = Configuration.Bacnet.ExternalPointAccessType.ConfirmedCOVSubscription OrElse fromResource.AccessType.Value = Configuration.Bacnet.ExternalPointAccessType.UnconfirmedCOVSubscription Then
                     toResource.ReadMethod.Value = Configuration.IP.BacnetIPNetworkValueReadMethod.SubscribeCOV
                     ' Only the ConfirmedCov access type gives a confirmed subscription.
-                    toResource.ConfirmedCov.Value = fromResource.AccessType.Value <> Configuration.Bacnet.ExternalPointAccessType.UnconfirmedCov
+                    toResource.ConfirmedCov.Value = fromResource.AccessType.Value <> Configuration.Bacnet.ExternalPointAccessType.UnconfirmedCOVSubscription
                     toResource.MaxReceiveTime.SetBaseUnits(fromResource.PollTime.BaseUnits)
                     toResource.MaxReceiveTime.BaseValue = fromResource.PollTime.BaseValue
                     toResource.CovSubscriptionTime.SetBaseUnits(fromResource.ServiceTime.BaseUnits)
                     toResource.CovSubscriptionTime.BaseValue = fromResource.ServiceTime.BaseValue
-                ElseIf fromResource.AccessType.Value = Configuration.Bacnet.ExternalPointAccessType.ReceiveBroadcast Then
+                ElseIf fromResource.AccessType.Value = Configuration.Bacnet.ExternalPointAccessType.ReceiveBroadcastCOV Then
                     toResource.ReadMethod.Value = Configuration.IP.BacnetIPNetworkValueReadMethod.ReceiveBroadcast
                     ' On the broadcast path the current device maps to accepting broadcasts from
                     ' any device.
@@ -286,7 +286,7 @@ Namespace Compatibility.IP
 
         Private Sub ConfigureNetworkValueHasWriteFromBacnet(fromResource As Configuration.Bacnet.BacnetExternalPointResource, toResource As Configuration.IP.BacnetIPNetworkValueResource, project As Project)
             If fromResource.UseCurrentDevice.Value Then
-                If fromResource.AccessType.Value = Configuration.Bacnet.ExternalPointAccessType.LocalBroadcast OrElse fromResource.AccessType.Value = Configuration.Bacnet.ExternalPointAccessType.GlobalBroadcast Then
+                If fromResource.AccessType.Value = Configuration.Bacnet.ExternalPointAccessType.SendLocalBroadcastCOV OrElse fromResource.AccessType.Value = Configuration.Bacnet.ExternalPointAccessType.SendGlobalBroadcastCOV Then
                     ConfigureTargetResourceBroadcastMode(fromResource, project)
                     ' Integer.MinValue is not a defined operation. It marks this entry as a
                     ' placeholder, because the broadcast is now switched on at the target resource
@@ -326,7 +326,7 @@ Namespace Compatibility.IP
 
             Dim targetResource As Configuration.ResourceUsageInfo = Nothing
             Dim broadcastMode As Configuration.IP.BacnetIPNetworkValueBroadcastMode
-            If fromResource.AccessType.Value = Configuration.Bacnet.ExternalPointAccessType.LocalBroadcast Then
+            If fromResource.AccessType.Value = Configuration.Bacnet.ExternalPointAccessType.SendLocalBroadcastCOV Then
                 broadcastMode = Configuration.IP.BacnetIPNetworkValueBroadcastMode.Local
             Else
                 broadcastMode = Configuration.IP.BacnetIPNetworkValueBroadcastMode.Global

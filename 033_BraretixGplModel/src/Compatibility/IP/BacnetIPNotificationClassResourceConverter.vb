@@ -77,7 +77,7 @@ Namespace Compatibility.IP
 
                 ' The destination list is rebuilt from scratch, so the target holds only the
                 ' copied recipients.
-                toResource.Destinations.ClearElements()
+                toResource.Destinations.Clear()
 
                 Dim eltIndex As Integer = 0
                 For Each fromRecipient As BacnetIPNotificationRecipient In fromResource.Recipients.Value
@@ -133,7 +133,7 @@ Namespace Compatibility.IP
                     End Try
                     ' This is outside the inner Try, so a recipient that failed to copy is still
                     ' counted against the limit.
-                    toResource.Destinations.AddElement(toRecipient)
+                    toResource.Destinations.Add(toRecipient)
                 Next
 
             Catch ex As Exception

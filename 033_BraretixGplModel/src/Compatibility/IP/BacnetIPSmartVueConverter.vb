@@ -135,7 +135,7 @@ Namespace Compatibility.IP
 
         Private Sub ConvertBacnetObjectIdentifierToIP(binding As Configuration.IP.SmartVueBindingInfo, platform As IPPlatform)
             Select Case binding.ObjectIdentifier.ObjectType
-                Case network.Data.Bacnet.ObjectType.BacnetAnalogInput, network.Data.Bacnet.ObjectType.BacnetAnalogOutput, network.Data.Bacnet.ObjectType.BacnetAnalogValue, network.Data.Bacnet.ObjectType.BacnetBinaryInput, network.Data.Bacnet.ObjectType.BacnetBinaryOutput, network.Data.Bacnet.ObjectType.BacnetBinaryValue, network.Data.Bacnet.ObjectType.BacnetAnalogValueFloat, network.Data.Bacnet.ObjectType.BacnetBinaryValueBoolean
+                Case network.Data.Bacnet.ObjectType.AnalogInput, network.Data.Bacnet.ObjectType.AnalogOutput, network.Data.Bacnet.ObjectType.AnalogValue, network.Data.Bacnet.ObjectType.BinaryInput, network.Data.Bacnet.ObjectType.BinaryOutput, network.Data.Bacnet.ObjectType.BinaryValue, network.Data.Bacnet.ObjectType.AnalogValue, network.Data.Bacnet.ObjectType.BinaryValue
                     ' Only the analog and binary types listed above are shifted, and only below
                     ' instance 1000. AnalogValue 5 becomes 105, 999 becomes 1099, and 1000 stays
                     ' 1000.
@@ -148,7 +148,7 @@ Namespace Compatibility.IP
 
         Private Sub ConvertIPObjectIdentifierToBacnet(binding As Configuration.Bacnet.SmartVueBindingInfo, platform As BacnetPlatform)
             Select Case binding.ObjectIdentifier.ObjectType
-                Case network.Data.Bacnet.ObjectType.BacnetAnalogInput, network.Data.Bacnet.ObjectType.BacnetAnalogOutput, network.Data.Bacnet.ObjectType.BacnetAnalogValue, network.Data.Bacnet.ObjectType.BacnetBinaryInput, network.Data.Bacnet.ObjectType.BacnetBinaryOutput, network.Data.Bacnet.ObjectType.BacnetBinaryValue, network.Data.Bacnet.ObjectType.BacnetAnalogValueFloat, network.Data.Bacnet.ObjectType.BacnetBinaryValueBoolean
+                Case network.Data.Bacnet.ObjectType.AnalogInput, network.Data.Bacnet.ObjectType.AnalogOutput, network.Data.Bacnet.ObjectType.AnalogValue, network.Data.Bacnet.ObjectType.BinaryInput, network.Data.Bacnet.ObjectType.BinaryOutput, network.Data.Bacnet.ObjectType.BinaryValue, network.Data.Bacnet.ObjectType.AnalogValue, network.Data.Bacnet.ObjectType.BinaryValue
                     ' Shifts back by 100 below instance 3000, so 105 returns to 5 and 1099 to 999.
                     ' An IP instance of 2000 also becomes 1900.
                     If binding.ObjectIdentifier.InstanceId < 3000 Then

@@ -65,7 +65,7 @@ Public Class IPLcdConverter
 		NLog.LogManager.GetLogger("PlatformTraceSource").Info("Copying resource 'IP LCD Customization' into project.")
 
 		Try
-			FromIpLcdResourceToConfigurationHolder(fromResource, toResource.ConfigurationHolder)
+			FromIpLcdResourceToConfigurationHolder(fromResource, toResource.ConfigHolder)
 		Catch ex As Exception
 			NLog.LogManager.GetLogger("PlatformTraceSource").Error($"Unable to copy resource 'Bacnet LCD Customization' into project.", ex)
 		End Try
@@ -110,7 +110,7 @@ Public Class IPLcdConverter
 		NLog.LogManager.GetLogger("PlatformTraceSource").Info("Copying resource 'Bacnet LCD Customization' into project.")
 
 		Try
-			FromConfigurationHolderToIpLcdResource(fromResource.ConfigurationHolder, toResource)
+			FromConfigurationHolderToIpLcdResource(fromResource.ConfigHolder, toResource)
 		Catch ex As Exception
 			NLog.LogManager.GetLogger("PlatformTraceSource").Error($"Unable to copy resource 'Bacnet LCD Customization' into project.", ex)
 		End Try
@@ -154,7 +154,7 @@ Public Class IPLcdConverter
 		NLog.LogManager.GetLogger("PlatformTraceSource").Info("Copying resource 'IP LCD Customization' into project.")
 
 		Try
-			FromIpLcdResourceToConfigurationHolder(fromResource, toResource.ConfigurationHolder)
+			FromIpLcdResourceToConfigurationHolder(fromResource, toResource.ConfigHolder)
 		Catch ex As Exception
 			NLog.LogManager.GetLogger("PlatformTraceSource").Error($"Unable to copy resource 'ShortStack LCD Customization' into project.", ex)
 		End Try
@@ -199,7 +199,7 @@ Public Class IPLcdConverter
 		NLog.LogManager.GetLogger("PlatformTraceSource").Info("Copying resource 'ShortStack LCD Customization' into project.")
 
 		Try
-			FromConfigurationHolderToIpLcdResource(fromResource.ConfigurationHolder, toResource)
+			FromConfigurationHolderToIpLcdResource(fromResource.ConfigHolder, toResource)
 		Catch ex As Exception
 			NLog.LogManager.GetLogger("PlatformTraceSource").Error($"Unable to copy resource 'ShortStack LCD Customization' into project.", ex)
 		End Try

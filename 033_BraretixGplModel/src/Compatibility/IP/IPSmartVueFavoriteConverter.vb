@@ -109,9 +109,9 @@ Public Class IPSmartVueFavoriteConverter
     ''' </summary>
     Private Function GetBacnetIPSmartVueModuleObjectResources(ByVal resources As List(Of ResourceUsageInfo), ByVal resource As Configuration.IP.IPSmartVueModuleResource) As List(Of Configuration.IP.BacnetIPSmartVueObjectResource)
         Dim indexesOfResources As Integer() = {
-            resource.GetInputResourceIndex(SmartVueInputType.Temp),
+            resource.GetInputResourceIndex(SmartVueInputType.SpaceTemp),
             resource.GetInputResourceIndex(SmartVueInputType.Light),
-            resource.GetInputResourceIndex(SmartVueInputType.Humid),
+            resource.GetInputResourceIndex(SmartVueInputType.Humidity),
             resource.GetInputResourceIndex(SmartVueInputType.Co2)
         }
 

@@ -239,7 +239,7 @@ Namespace Configuration.IP
             ' index and the old one did, the attribute is removed and a free address is picked.
             ' Otherwise the user's address is kept.
             If genericExtension.StaticExtensionIndex >= 0 Then
-                MacAddress.AddAttribute(New OperationalAttribute())
+                MacAddress.AddAttribute(New OperationalAttribute(False))
                 MacAddress.Value = genericExtension.StaticExtensionIndex + 1
             ElseIf MacAddress.HasAttribute(Of OperationalAttribute)() Then
                 MacAddress.RemoveAttribute(Of OperationalAttribute)()
@@ -261,7 +261,7 @@ Namespace Configuration.IP
                 ' A bitfield register becomes one point per field. All of them share the
                 ' register's Address and are told apart by Offset and Length. Any other register
                 ' becomes a single point.
-                If registerInfo.DataType = GenericExtensionRegisterDataType.Bitfield OrElse registerInfo.DataType = GenericExtensionRegisterDataType.BitfieldExtended Then
+                If registerInfo.DataType = GenericExtensionRegisterDataType.Bit OrElse registerInfo.DataType = GenericExtensionRegisterDataType.BitfieldExtended Then
                     For Each field As GenericExtensionBitfieldInfo In registerInfo.Bitfields
                         Dim point As IPGenericExtensionPoint = Platform.CreateSurrogateInstance(Of IPGenericExtensionPoint)(DevicePlatform)
                         point.Key = field.Key

@@ -10,16 +10,16 @@ Public Class IPGenericExtensionToModbusConfigurationHelper
     Public Shared Function GetModbusRegisterType(registerInfo As GenericExtensionRegisterInfo) As ModbusRegisterType
         ' Any register type not listed throws InvalidOperationException.
         Select Case registerInfo.RegisterType
-            Case GenericExtensionRegisterType.Coil
+            Case GenericExtensionRegisterType.RegisterTypeCoil
                 Return ModbusRegisterType.Coil
 
-            Case GenericExtensionRegisterType.DiscreteInput
+            Case GenericExtensionRegisterType.RegisterTypeDiscreateInput
                 Return ModbusRegisterType.DiscreteInput
 
-            Case GenericExtensionRegisterType.InputRegister
+            Case GenericExtensionRegisterType.RegisterTypeInputRegister
                 Return ModbusRegisterType.InputRegister
 
-            Case GenericExtensionRegisterType.HoldingRegister
+            Case GenericExtensionRegisterType.RegisterTypeHoldingRegister
                 Return ModbusRegisterType.HoldingRegister
 
             Case Else
@@ -33,22 +33,22 @@ Public Class IPGenericExtensionToModbusConfigurationHelper
             Case GenericExtensionRegisterDataType.Float
                 Return ModbusPointDataType.Float
 
-            Case GenericExtensionRegisterDataType.Int32
+            Case GenericExtensionRegisterDataType.Long
                 Return ModbusPointDataType.Int32
 
-            Case GenericExtensionRegisterDataType.Uint32
+            Case GenericExtensionRegisterDataType.ULong
                 Return ModbusPointDataType.UInt32
 
-            Case GenericExtensionRegisterDataType.Int16
+            Case GenericExtensionRegisterDataType.Integer
                 Return ModbusPointDataType.Int16
 
-            Case GenericExtensionRegisterDataType.Uint16
+            Case GenericExtensionRegisterDataType.UInteger
                 Return ModbusPointDataType.UInt16
 
-            Case GenericExtensionRegisterDataType.BitField
+            Case GenericExtensionRegisterDataType.Bit
                 Return ModbusPointDataType.BitField
 
-            Case GenericExtensionRegisterDataType.StatusUpdate
+            Case GenericExtensionRegisterDataType.Update
                 ' StatusUpdate registers map to the Modbus Update data type.
                 Return ModbusPointDataType.Update
 
@@ -72,7 +72,7 @@ Public Class IPGenericExtensionToModbusConfigurationHelper
         ' gives NoSwap.
         For Each GenericExtensionRegisterInfo As GenericExtensionRegisterInfo In extensionInfo.GenericExtensionRegisterDataInfos
             Select Case GenericExtensionRegisterInfo.DataType
-                Case GenericExtensionRegisterDataType.Int16, GenericExtensionRegisterDataType.Uint16, GenericExtensionRegisterDataType.BitField, GenericExtensionRegisterDataType.StatusUpdate
+                Case GenericExtensionRegisterDataType.Integer, GenericExtensionRegisterDataType.UInteger, GenericExtensionRegisterDataType.Bit, GenericExtensionRegisterDataType.Update
 
                     Select Case GenericExtensionRegisterInfo.Endianness
                         ' For 16-bit registers, only Big produces a swap. Every other endianness,
@@ -97,7 +97,7 @@ Public Class IPGenericExtensionToModbusConfigurationHelper
         ' The same first-match rule applies, but only Int32 and Uint32 registers are considered.
         For Each GenericExtensionRegisterInfo As GenericExtensionRegisterInfo In extensionInfo.GenericExtensionRegisterDataInfos
             Select Case GenericExtensionRegisterInfo.DataType
-                Case GenericExtensionRegisterDataType.Int32, GenericExtensionRegisterDataType.Uint32
+                Case GenericExtensionRegisterDataType.Long, GenericExtensionRegisterDataType.ULong
                     Select Case GenericExtensionRegisterInfo.Endianness
                         Case Configuration.Modbus.ModbusEndianness.Big
                             ' Big swaps both bytes and words. BigWordSwap swaps only words, and

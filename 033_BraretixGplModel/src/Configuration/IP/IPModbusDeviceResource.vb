@@ -433,7 +433,7 @@ Namespace Configuration.IP
         Private Sub AssignIPAddressAttributes()
             ' The validator is removed first and added back only in TCP/IP mode, so an RS-485
             ' device's unused IP address is never checked.
-            IPAddress.RemoveAttributes(Of CustomValidatorAttribute)()
+            IPAddress.RemoveAttribute(Of CustomValidatorAttribute)()
             IPAddress.AddAttribute(New OperationalAttribute(AttachedNetwork.Value < 0))
             IPAddress.AddAttribute(New XmlVisibleAttribute(AttachedNetwork.Value < 0))
             If AttachedNetwork.Value < 0 Then
@@ -444,7 +444,7 @@ Namespace Configuration.IP
         Private Sub AssignIPPortAttributes()
             ' As with the IP address, the port range check exists only while the device uses
             ' TCP/IP.
-            IPPort.RemoveAttributes(Of RangeAttribute)()
+            IPPort.RemoveAttribute(Of RangeAttribute)()
             IPPort.AddAttribute(New OperationalAttribute(AttachedNetwork.Value < 0))
             IPPort.AddAttribute(New XmlVisibleAttribute(AttachedNetwork.Value < 0))
             If AttachedNetwork.Value < 0 Then

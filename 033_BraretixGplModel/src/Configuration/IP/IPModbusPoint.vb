@@ -238,7 +238,7 @@ Namespace Configuration.IP
       Me.AddProperty(New GenericProperty(Of EngineeringUnits)(Me, "DataUnits"))
       Me.AddProperty(New GenericProperty(Of ModbusPointAccessType)(Me, "AccessType"))
       Me.AddProperty(New GenericProperty(Of Single)(Me, "DefaultValue"))
-      Me.AddProperty(New PropertyWithUnits(Of Single)(Me, "UpdateInterval", EngineeringUnits.Sec))
+      Me.AddProperty(New PropertyWithUnits(Of Single)(Me, "UpdateInterval", EngineeringUnits.Seconds))
       Me.AddProperty(New GenericProperty(Of EngineeringUnits)(Me, "ValueUnits"))
       Me.AddProperty(New GenericProperty(Of Single)(Me, "Scale"))
       Me.AddProperty(New GenericProperty(Of Single)(Me, "Offset"))
@@ -252,7 +252,7 @@ Namespace Configuration.IP
       Me.AttachResourceReference(m_ResourceReferenceProp.Value)
 
       ' The polling interval is always expressed in seconds, and the user cannot switch its units.
-      Me.UpdateInterval.Units = UnitsManager.GetUnit(EngineeringUnits.Sec)
+      Me.UpdateInterval.Units = UnitsManager.GetUnit(EngineeringUnits.Seconds)
       Me.UpdateInterval.FreezeUnits = True
 
       ' During deserialization the state update is deferred to OnDeserializationProcessCompleted,

@@ -271,7 +271,7 @@ Public Class IPMultiSensorResource
       resource.InputType.Value = type
 
       '   Create relationship between the owner module and this input resource.
-      Me.ResourceManager.AddRelation(Me, resource, ResourceRelationshipType.Headquarter)
+      Me.ResourceManager.AddRelation(Me, resource, ResourceRelationshipType.Association)
 
       '   Save changes.
       resource.Save()

@@ -133,7 +133,7 @@ Namespace Configuration.IP
         ''' Implemented privately so callers go through the interface; subclasses change the entries
         ''' by overriding BuildDeviceFileEntries.
         ''' </summary>
-        Private Function ProvideDeviceFileEntriesToWrite() As List(Of IDeviceFileEntry) Implements IDeviceFileEntryProvider.ProvideDeviceFileEntriesToWrite
+        Friend Function ProvideDeviceFileEntriesToWrite() As List(Of IDeviceFileEntry) Implements IDeviceFileEntryProvider.ProvideDeviceFileEntriesToWrite
             Return Me.BuildDeviceFileEntries()
         End Function
 

@@ -574,7 +574,7 @@ Namespace Configuration.IP
 
       ' Stays None when the configuration is empty, malformed, lacks ScheduleValueType, or has an
       ' unknown code.
-      Dim retVal As ScheduleValueType = ScheduleValueType.None
+      Dim retVal As ScheduleValueType = ScheduleValueType.Unsupported
 
       If XmlConfiguration IsNot Nothing AndAlso Not String.IsNullOrEmpty(XmlConfiguration.Value) Then
         Dim codeValue As String
@@ -612,7 +612,7 @@ Namespace Configuration.IP
         Next
       Next
 
-      Return ScheduleValueType.None
+      Return ScheduleValueType.Unsupported
 
     End Function
 

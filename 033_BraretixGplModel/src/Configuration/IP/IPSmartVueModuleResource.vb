@@ -141,7 +141,7 @@ Browsable(False)>
       If prop Is BindingsXml Then
         ' The bindings are written to a separate file named from Index + 1, e.g. index 0 writes
         ' ComSensorBindings1.xml.
-        info.AddValue(BindingsXml.Name, New OuterableObject(String.Format("Config\IP\ComSensors\ComSensorBindings{0}.xml", Index + 1), BindingsXml.GetSerializedValue(String.Empty)))
+        info.AddValue(BindingsXml.Name, New OuterableObject(String.Format("Config\IP\ComSensors\ComSensorBindings{0}.xml", Index + 1), If(BindingsXml.Value, String.Empty)))
       Else
         MyBase.SerializeProperty(prop, info)
       End If
@@ -182,7 +182,7 @@ Browsable(False)>
 
       ' Config reads the first source relation, so this relation is added before any input objects
       ' are created below.
-      Me.ResourceManager.AddRelation(Me, config)
+      Me.ResourceManager.AddRelation(Me, config, ResourceRelationshipType.Association)
 
       If Me.Config IsNot Nothing Then
         ' Loading the bindings needs the scene configuration's SceneManager, so they stay empty
@@ -219,7 +219,7 @@ Browsable(False)>
         res.ObjectName.Value = Me.GetDefaultNameToDisplay & " " & EnumTools.GetEnumMemberDescription(GetType(SmartVueInputType), type)
         res.InputType.Value = type
 
-        Me.ResourceManager.AddRelation(Me, res, ResourceRelationshipType.Child)
+        Me.ResourceManager.AddRelation(Me, res, ResourceRelationshipType.Association)
 
         res.Save()
 
@@ -290,11 +290,11 @@ Browsable(False)>
           ' A binding whose identifier is UInteger.MaxValue is not reported when no resource name
           ' resolves for it. Any other unresolvable identifier is a fatal error on that register.
           If [String].IsNullOrEmpty(binding.GetResourceNameFromObjectIdentifier(Me.ResourceManager)) AndAlso binding.NumericObjectIdentifier.Value <> UInteger.MaxValue Then
-            output.AddError("The BACnet object is no longer available.", ErrorSeverity.FatalError, binding.Register.Value)
-          ElseIf TypeOf resource Is BacnetIPHardwareInputResource AndAlso DirectCast(resource, BacnetIPHardwareInputResource).SignalInterpretation.Value = HardwareInputSignalInterpretation.None Then
-            output.AddError(String.Format("The BACnet object is not valid: the {0} is not configured.", DirectCast(resource, BacnetIPHardwareInputResource).GetDefaultNameToDisplay), ErrorSeverity.FatalError, binding.Register.Value)
-          ElseIf TypeOf resource Is BacnetIPHardwareOutputResource AndAlso DirectCast(resource, BacnetIPHardwareOutputResource).SignalType.Value = HardwareOutputSignalType.None Then
-            output.AddError(String.Format("The BACnet object is not valid: the {0} is not configured.", DirectCast(resource, BacnetIPHardwareOutputResource).GetDefaultNameToDisplay), ErrorSeverity.FatalError, binding.Register.Value)
+            output.AddError("The BACnet object is no longer available.", ErrorSeverity.Critical, binding.Register.Value)
+          ElseIf TypeOf resource Is BacnetIPHardwareInputResource AndAlso DirectCast(resource, BacnetIPHardwareInputResource).SignalInterpretation.Value = BacnetIPInputSignalInterpretation.Disconnected Then
+            output.AddError(String.Format("The BACnet object is not valid: the {0} is not configured.", DirectCast(resource, BacnetIPHardwareInputResource).GetDefaultNameToDisplay), ErrorSeverity.Critical, binding.Register.Value)
+          ElseIf TypeOf resource Is BacnetIPHardwareOutputResource AndAlso DirectCast(resource, BacnetIPHardwareOutputResource).SignalType.Value = BacnetIPOutputSignalType.Unassigned Then
+            output.AddError(String.Format("The BACnet object is not valid: the {0} is not configured.", DirectCast(resource, BacnetIPHardwareOutputResource).GetDefaultNameToDisplay), ErrorSeverity.Critical, binding.Register.Value)
           End If
         End If
       Next

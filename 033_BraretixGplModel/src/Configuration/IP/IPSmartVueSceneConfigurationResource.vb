@@ -204,10 +204,10 @@ Namespace Configuration.IP
         Protected Overrides Sub SerializeProperty(prop As ObjectProperty, info As SerializationInfo)
             If ReferenceEquals(prop, ManagerXml) Then
                 'Allows external file modification
-                info.AddValue(ManagerXml.Name, New OuterableObject("Config\IP\ComSensors\CommonConfig.xml", ManagerXml.GetSerializedValue(String.Empty)))
+                info.AddValue(ManagerXml.Name, New OuterableObject("Config\IP\ComSensors\CommonConfig.xml", If(ManagerXml.Value, String.Empty)))
             ElseIf ReferenceEquals(prop, BindingsXml) Then
                 'Allows external file modification
-                info.AddValue(BindingsXml.Name, New OuterableObject("Config\IP\ComSensors\CommonBindings.xml", BindingsXml.GetSerializedValue(String.Empty)))
+                info.AddValue(BindingsXml.Name, New OuterableObject("Config\IP\ComSensors\CommonBindings.xml", If(BindingsXml.Value, String.Empty)))
             Else
                 MyBase.SerializeProperty(prop, info)
             End If
@@ -291,7 +291,7 @@ Namespace Configuration.IP
             ' resource whose first child scene is Welcome gets the unit icon that matches the
             ' project measurement system, and Save persists it.
             If IsNew AndAlso SceneManager.RootScenes(0).ChildrenScenes(0).SceneType = SmartVueSceneType.Welcome Then
-                Dim unit = CType(IIf(ResourceManager.Project.MeasurementSystem = Network.Data.MeasurementSystem.Imperial, SmartVueUnitIcon.Fahrenheit, SmartVueUnitIcon.Celsius), SmartVueUnit)
+                Dim unit = CType(IIf(ResourceManager.Project.MeasurementSystem = Network.Data.MeasurementSystem.US, SmartVueUnitIcon.DegreesFahrenheit, SmartVueUnitIcon.DegreesCelsius), SmartVueUnit)
                 SceneManager.RootScenes(0).ChildrenScenes(0).UnitIcon.Value = New SmartVueValueHolder(unit)
                 Save()
             End If
@@ -395,18 +395,18 @@ Namespace Configuration.IP
                     ' here.
                     If String.IsNullOrEmpty(binding.GetResourceNameFromObjectIdentifier(ResourceManager)) AndAlso
                        binding.NumericObjectIdentifier.Value <> UInteger.MaxValue Then
-                        output.AddError("The BACnet object is no longer available.", ErrorSeverity.Fatal, CType(binding.Register.Value, ISmartVueEntity))
+                        output.AddError("The BACnet object is no longer available.", ErrorSeverity.Critical, CType(binding.Register.Value, ISmartVueEntity))
                     Else
                         ' The first matching TypeOf case wins. Other resource types, and a
                         ' resource of Nothing, pass without further checks.
                         Select Case True
                             Case TypeOf resource Is BacnetIPHardwareInputResource
-                                If CType(resource, BacnetIPHardwareInputResource).SignalInterpretation.Value = HardwareInputSignalInterpretation.NotConfigured Then
-                                    output.AddError(String.Format("The BACnet object is not valid: the {0} is not configured.", resource.GetDefaultNameToDisplay()), ErrorSeverity.Fatal, CType(binding.Register.Value, ISmartVueEntity))
+                                If CType(resource, BacnetIPHardwareInputResource).SignalInterpretation.Value = BacnetIPInputSignalInterpretation.Disconnected Then
+                                    output.AddError(String.Format("The BACnet object is not valid: the {0} is not configured.", resource.GetDefaultNameToDisplay()), ErrorSeverity.Critical, CType(binding.Register.Value, ISmartVueEntity))
                                 End If
                             Case TypeOf resource Is BacnetIPHardwareOutputResource
-                                If CType(resource, BacnetIPHardwareOutputResource).SignalType.Value = HardwareOutputSignalType.NotConfigured Then
-                                    output.AddError(String.Format("The BACnet object is not valid: the {0} is not configured.", resource.GetDefaultNameToDisplay()), ErrorSeverity.Fatal, CType(binding.Register.Value, ISmartVueEntity))
+                                If CType(resource, BacnetIPHardwareOutputResource).SignalType.Value = BacnetIPOutputSignalType.Unassigned Then
+                                    output.AddError(String.Format("The BACnet object is not valid: the {0} is not configured.", resource.GetDefaultNameToDisplay()), ErrorSeverity.Critical, CType(binding.Register.Value, ISmartVueEntity))
                                 End If
                         End Select
                     End If
@@ -415,7 +415,7 @@ Namespace Configuration.IP
 
         End Sub
 
-        Public Overrides Sub ResetConfiguration()
+        Public Overrides Sub ResetConfiguration() Implements ISmartVueSceneConfigurationResource.ResetConfiguration
             ' After clearing scenes and all bindings, the unit icon is set again by the same
             ' measurement-system rule used in InternalSetupResource.
             SceneManager.ResetToDefault()
@@ -423,7 +423,7 @@ Namespace Configuration.IP
             For Each relation In GetRelationsAsTarget()
                 DirectCast(relation.FromResource, IPSmartVueModuleResource).RegisterBindings.Clear()
             Next
-            Dim unit = CType(IIf(ResourceManager.Project.MeasurementSystem = Network.Data.MeasurementSystem.Imperial, SmartVueUnitIcon.Fahrenheit, SmartVueUnitIcon.Celsius), SmartVueUnit)
+            Dim unit = CType(IIf(ResourceManager.Project.MeasurementSystem = Network.Data.MeasurementSystem.US, SmartVueUnitIcon.DegreesFahrenheit, SmartVueUnitIcon.DegreesCelsius), SmartVueUnit)
             SceneManager.RootScenes(0).ChildrenScenes(0).UnitIcon.Value = New SmartVueValueHolder(unit)
         End Sub
 
@@ -461,7 +461,7 @@ Namespace Configuration.IP
 
         Private Sub SceneManagerRegisterRemoved(sender As Object, e As SmartVueRegisterEventArgs) Handles m_SceneManager.RegisterRemoved
             ' Only Standard-section removals require module-side bindings to be cleaned on save.
-            If e.Register.Section = SmartVueRegisterSection.Standard Then
+            If e.Register.Section = SmartVueRegisterSection.StandardRegisters Then
                 m_StandardRegistersRemoved = True
             End If
         End Sub

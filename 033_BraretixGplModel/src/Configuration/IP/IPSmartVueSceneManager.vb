@@ -140,7 +140,7 @@ Namespace Configuration.IP
 
       If xmlScene.TimeOutScene.Value <> 0 Then
         XmlTools.SetAttributeValue("timeoutScene", sceneNode, xmlScene.TimeOutScene.Value)
-      ElseIf scene.SceneFunction.Value = SmartVueSceneFunction.ChangeRegisterValue Then
+      ElseIf scene.SceneFunction.Value = SmartVueSceneFunction.ChangeRegister Then
         XmlTools.SetAttributeValue("timeoutScene", sceneNode, xmlScene.MenuButtonScene.Value)
       End If
       If xmlScene.NextScene.Value <> 0 Then
@@ -178,6 +178,50 @@ Namespace Configuration.IP
         WriteValueHolder("value", scene.SceneValue.Value, sceneNode)
       End If
     End Sub
+    Private Sub WriteSceneEditingParameters(ByVal sceneNode As XmlNode, ByVal scene As SmartVueScene)
+      'Increment and limits (used only for edit scenes); a limit is a static value or a register.
+      If {SmartVueSceneFunction.EditWithUpAndDown, SmartVueSceneFunction.DisplayEditWithUpAndDown}.Contains(scene.SceneFunction.Value) Then
+        XmlTools.SetAttributeValue("increment", sceneNode, scene.Increment.Value)
+        If scene.EnableLowLimit.Value Then
+          If scene.IsLowLimitTypeStatic.Value Then
+            XmlTools.SetAttributeValue("lowLimitValue", sceneNode, scene.LowLimitValue.Value)
+          Else
+            WriteValueHolder("lowLimitRegister", scene.LowLimitRegister.Value, sceneNode)
+          End If
+        End If
+        If scene.EnableHighLimit.Value Then
+          If scene.IsHighLimitTypeStatic.Value Then
+            XmlTools.SetAttributeValue("highLimitValue", sceneNode, scene.HighLimitValue.Value)
+          Else
+            WriteValueHolder("highLimitRegister", scene.HighLimitRegister.Value, sceneNode)
+          End If
+        End If
+        If scene.EditRealTime.Value Then
+          XmlTools.SetAttributeValue("editRealTime", sceneNode, "true")
+        End If
+        If scene.AllowNullValue.Value Then
+          XmlTools.SetAttributeValue("allowNullValue", sceneNode, "true")
+        End If
+      End If
+    End Sub
+
+    Private Sub WriteScenePrecision(ByVal sceneNode As XmlNode, ByVal scene As SmartVueScene)
+      If scene.Precision.Value <> 0 Then
+        XmlTools.SetAttributeValue("precision", sceneNode, scene.Precision.Value)
+      End If
+    End Sub
+
+    Private Sub WriteSceneEnumerationFilter(ByVal sceneNode As XmlNode, ByVal scene As SmartVueScene)
+      'The filter is a static selection of enumeration members or a register holding it.
+      If scene.EnableEnumerationFilter.Value Then
+        If scene.IsStaticEnumerationFilter.Value Then
+          XmlTools.SetAttributeValue("enumerationFilterSelection", sceneNode, scene.EnumerationFilterSelection.Value.GetSerializedValue())
+        Else
+          WriteValueHolder("filterRegister", scene.FilterRegister.Value, sceneNode)
+        End If
+      End If
+    End Sub
+
     Private Sub WriteSceneCondition(ByVal sceneNode As XmlNode, ByVal scene As SmartVueScene)
       ' An index of 0 or below means no condition. reverseCondition is only meaningful with a
       ' condition, so it is nested here.
@@ -201,7 +245,7 @@ Namespace Configuration.IP
       ElseIf scene.SceneValue.Value Is DefaultRegisters(DefaultRegisterIndex.BACnetDateAndDayOfWeek) Then
         ' For the default date register, the event depends on the display format: Date_Month gives
         ' 124, any other format gives 125.
-        If scene.DateTimeFormat.Value = SmartVueDateTimeFormat.Date_Month Then
+        If scene.DateTimeFormat.Value = SmartVueDateTimeFormat.DayAndMonth Then
           index = HardCodedSceneIndex.DateChangeBetween0_12Hours
         Else
           index = HardCodedSceneIndex.DateChangeBetween13_23Hours
@@ -215,19 +259,19 @@ Namespace Configuration.IP
     End Sub
 
     Private Sub WriteSceneWirelessCommissionning(ByVal sceneNode As XmlNode, ByVal scene As SmartVueScene)
-      If scene.SceneType = SmartVueSceneType.WirelessSensorCommissionning Then
+      If scene.SceneType = SmartVueSceneType.WirelessCommissioning Then
         XmlTools.SetAttributeValue("wirelessCommissionning", sceneNode, "true")
       End If
     End Sub
 
     Private Sub WriteScenePassword(ByVal sceneNode As XmlNode, ByVal scene As SmartVueScene)
-      If scene.SceneFunction.Value = SmartVueSceneFunction.PassWord Then
+      If scene.SceneFunction.Value = SmartVueSceneFunction.PasswordValidation Then
         XmlTools.SetAttributeValue("password", sceneNode, scene.Password.Value)
       End If
     End Sub
 
     Private Sub WriteSceneChangeRegisterInformation(ByVal sceneNode As XmlNode, ByVal scene As SmartVueScene)
-      If scene.SceneFunction.Value = SmartVueSceneFunction.ChangeRegisterValue Then
+      If scene.SceneFunction.Value = SmartVueSceneFunction.ChangeRegister Then
         XmlTools.SetAttributeValue("changeRegisterValue", sceneNode, scene.ChangeRegisterValue.Value)
       End If
     End Sub

@@ -317,7 +317,7 @@ Namespace Configuration.IP
             ' NoUnit.
             If siUnit >= 0 Then
                 uni = CType(siUnit, EngineeringUnits)
-                If GetProjectMeasurementSystem() = MeasurementSystem.US_Imperial Then
+                If GetProjectMeasurementSystem() = MeasurementSystem.US Then
                     ' In US Imperial projects the unit is replaced by the base US unit of its
                     ' group, not by a matching unit.
                     uni = UnitsManager.GetUnit(uni).Group.BaseUsUnit.Id

@@ -482,7 +482,7 @@ Public Class LogicalTreeResource
         If taggableResource.TagsProperty.Value IsNot Nothing Then
             Dim tags = taggableResource.TagsProperty.Value.OfType(Of LogicalTreeTag).ToList()
             If tags.Count = 0 Then Return
-            For Each tag In tags
+            For Each tag As LogicalTreeTag In tags
                 taggableResource.TagsProperty.Value.Remove(tag)
             Next
         End If
@@ -512,7 +512,7 @@ Public Class LogicalTreeResource
 
                 ' List logical tree tags for resource
                 Dim tagList = New List(Of Tuple(Of LogicalTreeTag, String))()
-                For Each tag In CType(resource, ITaggablePropertyContainer).TagsProperty.Value.OfType(Of LogicalTreeTag)()
+                For Each tag As LogicalTreeTag In CType(resource, ITaggablePropertyContainer).TagsProperty.Value.OfType(Of LogicalTreeTag)()
                     tagList.Add(New Tuple(Of LogicalTreeTag, String)(tag, FormatFolderPath(SplitFolderPath(CType(tag.Data.Value, String)))))
                 Next
 
@@ -614,7 +614,7 @@ Public Class LogicalTreeResource
 
         For Each taggableResource As ITaggablePropertyContainer In ResourceManager.GetResources(Of ITaggablePropertyContainer)(True)
             If taggableResource.TagsProperty.Value IsNot Nothing Then
-                For Each tag In taggableResource.TagsProperty.Value.OfType(Of LogicalTreeTag)()
+                For Each tag As LogicalTreeTag In taggableResource.TagsProperty.Value.OfType(Of LogicalTreeTag)()
                     Dim tagPath = SplitFolderPath(CType(tag.Data.Value, String))
                     If FormatFolderPath(tagPath).StartsWith(strOldPath) Then
                         Dim replace = New List(Of String)(newPath)

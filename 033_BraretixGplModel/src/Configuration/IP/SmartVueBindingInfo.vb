@@ -36,7 +36,7 @@ Namespace Configuration.IP
     End Sub
 
     Public Sub New(ByVal node As XmlNode, ByVal manager As SmartVueSceneManager)
-      Dim registerSection As SmartVueRegisterSection = XmlTools.GetAttributeValue("registerSection", node, SmartVueRegisterSection.Standard)
+      Dim registerSection As SmartVueRegisterSection = XmlTools.GetAttributeValue("registerSection", node, SmartVueRegisterSection.StandardRegisters)
       ' A missing registerIndex leaves Register as Nothing. Such a binding reports unbound and is
       ' dropped by the next clean or save.
       Dim registerIndex As Integer = XmlTools.GetAttributeValue("registerIndex", node, -1)

@@ -46,7 +46,7 @@ Namespace Debug.IP
         Private m_Paused As Boolean
 
         Private m_StartDebugFailCount As Integer
-        Private m_LastDebugPointReceivedDate As DateTime
+        Private m_LastDebugPointReceivedDate As Date
         Private m_CurrentNumberOfLoopsWithoutDebug As Integer
 
         Private m_DebugRefreshTime As Double = 1
@@ -154,7 +154,7 @@ Namespace Debug.IP
                     Throw New InvalidOperationException("The device is already being debugged on another computer.")
                 End Try
 
-                m_LastDebugPointReceivedDate = DateTime.Now
+                m_LastDebugPointReceivedDate = Date.Now
                 ' This is the starting loop count for LoopCount mode, using integer division. For
                 ' example, a CodeSize of 1024 gives 360, and a CodeSize above 368640 gives 1.
                 ' CodeSize must be non-zero or the division throws.
@@ -267,7 +267,7 @@ Namespace Debug.IP
                     ' Address -1 marks the end of one program loop. It is also looked up below and
                     ' is skipped when no debug point has that address.
                     If (address = EndLoopDebugAddress) Then
-                        If ((DateTime.Now.Subtract(m_LastDebugPointReceivedDate).TotalSeconds > 1.5)) Then
+                        If ((Date.Now.Subtract(m_LastDebugPointReceivedDate).TotalSeconds > 1.5)) Then
                             ' Over 1.5 s since the last end-of-loop marker shrinks the loop count
                             ' by 10%, and under 1.4 s grows it by 10%. Between those it is left
                             ' alone, which keeps reports about 1.4 to 1.5 s apart. For example,
@@ -275,7 +275,7 @@ Namespace Debug.IP
                             ' the 10% step rounds back to the same value and the count stops
                             ' moving.
                             m_CurrentNumberOfLoopsWithoutDebug = CInt(m_CurrentNumberOfLoopsWithoutDebug - m_CurrentNumberOfLoopsWithoutDebug * 0.1)
-                        ElseIf (DateTime.Now.Subtract(m_LastDebugPointReceivedDate).TotalSeconds < 1.4) Then
+                        ElseIf (Date.Now.Subtract(m_LastDebugPointReceivedDate).TotalSeconds < 1.4) Then
                             m_CurrentNumberOfLoopsWithoutDebug = CInt(m_CurrentNumberOfLoopsWithoutDebug + m_CurrentNumberOfLoopsWithoutDebug * 0.1)
                         End If
 
@@ -285,7 +285,7 @@ Namespace Debug.IP
                             m_CurrentNumberOfLoopsWithoutDebug = Short.MaxValue
                         End If
 
-                        m_LastDebugPointReceivedDate = DateTime.Now
+                        m_LastDebugPointReceivedDate = Date.Now
                     End If
 
                     Dim debugPoint As IPDebugPoint = Me.GetDebugPoint(address)

@@ -156,10 +156,10 @@ Public Class IPFileDebugger
     Private Sub VerifyProgramState()
         ' Verify the program instance is running
         Dim _bacnetSrv As IBacnetService = Platform.Device.GetService(Of IBacnetService)()
-        Dim _progInstObj As New ObjectIdentifier(ObjectType.ProgramObject, m_ProgramInstanceId)
+        Dim _progInstObj As New ObjectIdentifier(ObjectType.Program, m_ProgramInstanceId)
 
         If _bacnetSrv.ReadObjectProperty(_progInstObj, PropertyIdentifier.ProgramState, GetType(ProgramState)) <> ProgramState.Running Then
-            Dim _reason As String = _bacnetSrv.ReadObjectProperty(_progInstObj, PropertyIdentifier.Reason, GetType(String))
+            Dim _reason As String = _bacnetSrv.ReadObjectProperty(_progInstObj, PropertyIdentifier.ReasonForHalt, GetType(String))
             Throw New Exception("The program is not running. Reason : " & _reason)
         End If
     End Sub

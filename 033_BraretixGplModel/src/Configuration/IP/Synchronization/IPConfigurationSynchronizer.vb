@@ -176,12 +176,12 @@ Namespace Configuration.IP.Synchronization
                     ' example, 3 interpreted inputs, 1 input set to None and 2 typed outputs give
                     ' 5.
                     If TypeOf (resource) Is BacnetIPHardwareInputResource Then
-                        If CType(resource, BacnetIPHardwareInputResource).SignalInterpretation.Value <> SignalInterpretation.None Then
+                        If CType(resource, BacnetIPHardwareInputResource).SignalInterpretation.Value <> BacnetIPInputSignalInterpretation.Disconnected Then
                             projectIOCount += 1
                         End If
 
                     ElseIf TypeOf (resource) Is BacnetIPHardwareOutputResource Then
-                        If CType(resource, BacnetIPHardwareOutputResource).SignalType.Value <> OutputSignalType.None Then
+                        If CType(resource, BacnetIPHardwareOutputResource).SignalType.Value <> BacnetIPOutputSignalType.Unassigned Then
                             projectIOCount += 1
                         End If
                     End If
@@ -278,7 +278,7 @@ Namespace Configuration.IP.Synchronization
             ' IsUpdatingConfiguration is not checked before the update has begun.
             Thread.Sleep(1000) 'Give some time for config to be updated before checking the updating state
 
-            Dim startTime As DateTime = DateTime.Now
+            Dim startTime As Date = Date.Now
 
             m_Logger.Info("Waiting for the configuration to be processsed by the device...")
             While GfxService.IsUpdatingConfiguration()
@@ -286,7 +286,7 @@ Namespace Configuration.IP.Synchronization
 
                 'Check for timeout since it may take time to process several files
                 'Leave at most 5 minutes
-                If DateTime.Now.Subtract(startTime).TotalSeconds > 300 Then
+                If Date.Now.Subtract(startTime).TotalSeconds > 300 Then
                     m_Logger.Trace("Device taking too much time to load the new configuration, continue the process...")
                     Return
                 End If

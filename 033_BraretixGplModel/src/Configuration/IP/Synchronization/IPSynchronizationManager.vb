@@ -150,15 +150,15 @@ Namespace Configuration.IP.Synchronization
 
             ' DownloadConfiguration and CompileCodeAndSendToDevice are the only download options
             ' on by default.
-            Me.AddParameter(New SynchronizationParameter("DownloadConfiguration", "Project's Configuration", True, SynchronizationParameterOption.Standard Or SynchronizationParameterOption.SaveProject))
+            Me.AddParameter(New SynchronizationParameter("DownloadConfiguration", "Project's Configuration", True, SynchronizationParameterOption.Standard Or SynchronizationParameterOption.RequiresSavingProject))
             Me.AddParameter(New SynchronizationParameter("EnvysionDataTreeOverride", "Force ECLYPSE Designer data tree override", False, SynchronizationParameterOption.Standard))
             Me.AddParameter(New SynchronizationParameter("SendSchedules", "Send schedule's configuration", False, SynchronizationParameterOption.Standard))
-            Me.AddParameter(New SynchronizationParameter("WriteGeneralValues", "Reinitialize non-controller specific values", False, SynchronizationParameterOption.Standard Or SynchronizationParameterOption.SaveProject))
-            Me.AddParameter(New SynchronizationParameter("WriteControllerSpecificValues", "Reinitialize controller specific values", False, SynchronizationParameterOption.Standard Or SynchronizationParameterOption.SaveProject))
-            Me.AddParameter(New SynchronizationParameter("WriteControllerSpecificConfiguration", "Reinitialize controller specific configurations (Network objects, EnOcean)", False, SynchronizationParameterOption.Standard Or SynchronizationParameterOption.SaveProject))
+            Me.AddParameter(New SynchronizationParameter("WriteGeneralValues", "Reinitialize non-controller specific values", False, SynchronizationParameterOption.Standard Or SynchronizationParameterOption.RequiresSavingProject))
+            Me.AddParameter(New SynchronizationParameter("WriteControllerSpecificValues", "Reinitialize controller specific values", False, SynchronizationParameterOption.Standard Or SynchronizationParameterOption.RequiresSavingProject))
+            Me.AddParameter(New SynchronizationParameter("WriteControllerSpecificConfiguration", "Reinitialize controller specific configurations (Network objects, EnOcean)", False, SynchronizationParameterOption.Standard Or SynchronizationParameterOption.RequiresSavingProject))
             Me.AddParameter(New SynchronizationParameter("ResetPersistency", "Reinitialize persistency", False, SynchronizationParameterOption.Standard))
             Me.AddParameter(New SynchronizationParameter("ClearObjectValues", "Clear object's values and overrides", False, SynchronizationParameterOption.Standard))
-            Me.AddParameter(New SynchronizationParameter("CompileCodeAndSendToDevice", "Compile code and send it to device", True, SynchronizationParameterOption.Standard Or SynchronizationParameterOption.SaveProject))
+            Me.AddParameter(New SynchronizationParameter("CompileCodeAndSendToDevice", "Compile code and send it to device", True, SynchronizationParameterOption.Standard Or SynchronizationParameterOption.RequiresSavingProject))
             Me.AddParameter(New SynchronizationParameter("RebootController", "Reboot controller", False, SynchronizationParameterOption.Standard))
 
             ' UploadConfiguration is the only upload option left on by default.
@@ -166,20 +166,20 @@ Namespace Configuration.IP.Synchronization
             Me.AddParameter(New SynchronizationParameter("UploadNonControllerSpecific", "Update default value of non-controller specific values from priority 16", True, SynchronizationParameterOption.Standard))
             Me.AddParameter(New SynchronizationParameter("UploadControllerSpecific", "Update default value of controller specific values from priority 16", True, SynchronizationParameterOption.Standard))
 
-            Me.DownloadConfigurationParameter.Direction = SynchronizationDirection.Download
-            Me.WriteGeneralValuesParameter.Direction = SynchronizationDirection.Download
-            Me.WriteControllerSpecificValuesParameter.Direction = SynchronizationDirection.Download
-            Me.WriteControllerSpecificConfigurationParameter.Direction = SynchronizationDirection.Download
-            Me.ResetPersistencyParameter.Direction = SynchronizationDirection.Download
-            Me.SendSchedulesParameter.Direction = SynchronizationDirection.Download
-            Me.EnvysionDataTreeOverrideParameter.Direction = SynchronizationDirection.Download
-            Me.ClearObjectValuesParameter.Direction = SynchronizationDirection.Download
-            Me.RebootControllerParameter.Direction = SynchronizationDirection.Download
-            Me.CompileCodeAndSendToDeviceParameter.Direction = SynchronizationDirection.Download
+            Me.DownloadConfigurationParameter.Direction = SynchronizationDirection.DownloadToDevice
+            Me.WriteGeneralValuesParameter.Direction = SynchronizationDirection.DownloadToDevice
+            Me.WriteControllerSpecificValuesParameter.Direction = SynchronizationDirection.DownloadToDevice
+            Me.WriteControllerSpecificConfigurationParameter.Direction = SynchronizationDirection.DownloadToDevice
+            Me.ResetPersistencyParameter.Direction = SynchronizationDirection.DownloadToDevice
+            Me.SendSchedulesParameter.Direction = SynchronizationDirection.DownloadToDevice
+            Me.EnvysionDataTreeOverrideParameter.Direction = SynchronizationDirection.DownloadToDevice
+            Me.ClearObjectValuesParameter.Direction = SynchronizationDirection.DownloadToDevice
+            Me.RebootControllerParameter.Direction = SynchronizationDirection.DownloadToDevice
+            Me.CompileCodeAndSendToDeviceParameter.Direction = SynchronizationDirection.DownloadToDevice
 
-            Me.UploadConfigurationParameter.Direction = SynchronizationDirection.Upload
-            Me.UploadNonControllerSpecificParameter.Direction = SynchronizationDirection.Upload
-            Me.UploadControllerSpecificParameter.Direction = SynchronizationDirection.Upload
+            Me.UploadConfigurationParameter.Direction = SynchronizationDirection.UploadFromDevice
+            Me.UploadNonControllerSpecificParameter.Direction = SynchronizationDirection.UploadFromDevice
+            Me.UploadControllerSpecificParameter.Direction = SynchronizationDirection.UploadFromDevice
 
             ' These two parameters are registered with True above, so their starting value ends up
             ' False.
@@ -202,7 +202,7 @@ Namespace Configuration.IP.Synchronization
 
         Public Overrides Sub InitializeTasks()
 
-            If Me.Direction = SynchronizationDirection.Download AndAlso Me.IsParameterOptionSupported(SynchronizationParameterOption.SaveProject) Then
+            If Me.Direction = SynchronizationDirection.DownloadToDevice AndAlso Me.IsParameterOptionSupported(SynchronizationParameterOption.RequiresSavingProject) Then
                 ' On download the project is saved before any device task runs, right after
                 ' PrepareProject.
                 Me.Tasks.Add(New SynchronizationTaskInfo("Save project to database", AddressOf SaveProject))
@@ -256,7 +256,7 @@ Namespace Configuration.IP.Synchronization
 
             ' On upload the save comes after all reads, so the values read back are the ones
             ' stored.
-            If Me.Direction = SynchronizationDirection.Upload Then
+            If Me.Direction = SynchronizationDirection.UploadFromDevice Then
                 Me.Tasks.Add(New SynchronizationTaskInfo("Save project to database", AddressOf SaveProject))
             End If
 
@@ -341,7 +341,7 @@ Namespace Configuration.IP.Synchronization
                 Dim applyControllerSpecificData As Boolean = True
 
                 'if download: only apply controller specific data if no override
-                If Me.Direction = SynchronizationDirection.Download Then
+                If Me.Direction = SynchronizationDirection.DownloadToDevice Then
                     ' On download, controller-specific data is applied only when
                     ' controller-specific configurations are not being reinitialized. On upload it
                     ' is always applied once the outer condition holds.
@@ -442,7 +442,7 @@ Namespace Configuration.IP.Synchronization
             For Each res As BacnetIPObjectValueResource In valuesRes
                 ' Writing Nothing at priority 16 relinquishes that slot. The present value then
                 ' falls to a higher priority or to the relinquish default.
-                objectPropertyValues.Add(New Tuple(Of ObjectPropertyReference, Integer, Object)(New ObjectPropertyReference(res.GetObjectIdentifier(), PropertyIdentifier.PRESENT_VALUE), 16, Nothing))
+                objectPropertyValues.Add(New Tuple(Of ObjectPropertyReference, Integer, Object)(New ObjectPropertyReference(res.GetObjectIdentifier(), PropertyIdentifier.PresentValue), 16, Nothing))
             Next
 
             ' The device service is called only when there is at least one object to write.
@@ -528,7 +528,7 @@ Namespace Configuration.IP.Synchronization
             Dim readValues As Dictionary(Of ObjectPropertyReference, Object)
 
             For Each resource As BacnetIPObjectValueResource In valuesRes
-                objectReferences.Add(New ObjectPropertyReference(resource.GetObjectIdentifier(), PropertyIdentifier.PRIORITY_ARRAY))
+                objectReferences.Add(New ObjectPropertyReference(resource.GetObjectIdentifier(), PropertyIdentifier.PriorityArray))
                 ' CInt on the unsigned identifier throws OverflowException for values above
                 ' Int32.MaxValue. Dictionary.Add also throws if two resources share an identifier,
                 ' which aborts the whole upload.
@@ -605,7 +605,7 @@ Namespace Configuration.IP.Synchronization
                 ' RELINQUISH_DEFAULT is what the present value falls back to once all 16
                 ' priorities are empty. It is written with -1 in the priority position rather than
                 ' a 1 to 16 priority.
-                Dim defaultValueRef As New ObjectPropertyReference(res.GetObjectIdentifier(), PropertyIdentifier.RELINQUISH_DEFAULT)
+                Dim defaultValueRef As New ObjectPropertyReference(res.GetObjectIdentifier(), PropertyIdentifier.RelinquishDefault)
 
                 ' Value resources of any other type match no case and are not sent.
                 Select Case True
