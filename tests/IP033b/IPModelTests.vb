@@ -1,0 +1,51 @@
+Imports System.Xml
+Imports Braretix.Gpl.Model.Configuration.Common
+Imports Braretix.Gpl.Model.Configuration.IP
+
+''' <summary>The IP family's model (033): generic extension byte order and the SmartVue scene file.</summary>
+Public Class IPModelTests
+
+    Private Shared Function Extension(registers As String) As GenericExtensionInfo
+        Dim doc As New XmlDocument()
+        doc.LoadXml("<Module name=""Ext"" id=""1""><Registers>" & registers & "</Registers></Module>")
+        Return New GenericExtensionInfo(doc.DocumentElement)
+    End Function
+
+    <Fact>
+    Public Sub FirstMatchingRegisterSetsTheModbusByteOrdering()
+        ' Big endian: a 32-bit register swaps bytes and words, a 16-bit one swaps bytes only.
+        Dim info = Extension("<Register name=""a"" dataType=""Float"" Endianness=""0""/>" &
+                             "<Register name=""b"" dataType=""Long"" Endianness=""1""/>" &
+                             "<Register name=""c"" dataType=""Integer"" Endianness=""1""/>" &
+                             "<Register name=""d"" dataType=""Long"" Endianness=""0""/>")
+
+        Assert.Equal(ModbusPointByteOrdering.ByteSwap Or ModbusPointByteOrdering.WordSwap, IPGenericExtensionToModbusConfigurationHelper.GetModbusInt32ByteOrdering(info))
+        Assert.Equal(ModbusPointByteOrdering.ByteSwap, IPGenericExtensionToModbusConfigurationHelper.GetModbusInt16ByteOrdering(info))
+        Assert.Equal(ModbusPointByteOrdering.NoSwap, IPGenericExtensionToModbusConfigurationHelper.GetModbusInt16ByteOrdering(Extension("")))
+    End Sub
+
+    <Fact>
+    Public Sub EditSceneWritesItsPrecisionIncrementAndLimits()
+        Dim manager As New IPSmartVueSceneManager()
+        manager.ResetToDefault()
+        Dim scene = manager.CreateScene(SmartVueSceneType.NormalScene, SmartVueSceneFunction.EditWithUpAndDown, SmartVueSceneSection.MainRollingScenes)
+        scene.Name.Value = "Setpoint"
+        scene.Precision.Value = 1
+        scene.Increment.Value = 5
+        scene.EnableLowLimit.Value = True
+        scene.IsLowLimitTypeStatic.Value = True
+        scene.LowLimitValue.Value = 150
+        manager.RootScenes(0).ChildrenScenes.Add(scene)
+
+        Dim doc As New XmlDocument()
+        doc.AppendChild(doc.CreateElement("Config"))
+        manager.WriteToXmlNode(doc.DocumentElement)
+
+        Dim node = doc.SelectSingleNode("//Scene[@name='Setpoint']")
+        Assert.Equal("1", node.Attributes("precision").Value)
+        Assert.Equal("5", node.Attributes("increment").Value)
+        Assert.Equal("150", node.Attributes("lowLimitValue").Value)
+        Assert.Null(node.Attributes("highLimitValue"))
+    End Sub
+
+End Class
