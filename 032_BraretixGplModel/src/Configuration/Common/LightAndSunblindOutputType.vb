@@ -25,5 +25,8 @@ Namespace Configuration.Common
 
         <Description("Sunblind SMI 12-24V")>
         SunblindSMI12_24V
+
+        <Description("Light Dimming PWM")>
+        PWM = 8
     End Enum
 End Namespace

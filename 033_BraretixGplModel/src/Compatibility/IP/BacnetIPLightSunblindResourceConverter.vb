@@ -150,7 +150,7 @@ Namespace Compatibility.IP
             LogManager.GetLogger("PlatformTraceSource").Info("Copying resource '{0}' into resource '{1}'.", fromResource.GetDefaultNameToDisplay(), toResource.GetDefaultNameToDisplay())
             Try
                 ' Specific action
-                If fromResource.OutputType.Value = LightAndSunblindOutputType.PWM OrElse fromResource.OutputType.Value = LightAndSunblindOutputType.ZeroTo10V Then
+                If fromResource.OutputType.Value = LightAndSunblindOutputType.PWM OrElse fromResource.OutputType.Value = LightAndSunblindOutputType.LightDimming0_10V Then
                     toResource.DimmingManagement.Value = fromResource.DimmingManagement.Value
                     ' The source Value is written into the target BaseValue.
                     toResource.FadeTime.BaseValue = fromResource.FadeTime.Value
@@ -185,7 +185,7 @@ Namespace Compatibility.IP
             LogManager.GetLogger("PlatformTraceSource").Info("Copying resource '{0}' into resource '{1}'.", fromResource.GetDefaultNameToDisplay(), toLightOutput.GetDefaultNameToDisplay())
             Try
                 ' Specific action
-                If toLightOutput.OutputType.Value = LightAndSunblindOutputType.PWM OrElse toLightOutput.OutputType.Value = LightAndSunblindOutputType.ZeroTo10V Then
+                If toLightOutput.OutputType.Value = LightAndSunblindOutputType.PWM OrElse toLightOutput.OutputType.Value = LightAndSunblindOutputType.LightDimming0_10V Then
                     toLightOutput.CovIncrement.Value = fromResource.CovIncrement.Value
                     toLightOutput.ObjectUnit.Value = fromResource.ObjectUnit.Value
                 End If
@@ -334,7 +334,7 @@ Namespace Compatibility.IP
             LogManager.GetLogger("PlatformTraceSource").Info("Copying resource '{0}' into resource '{1}'.", fromResource.GetDefaultNameToDisplay(), toResource.GetDefaultNameToDisplay())
             Try
                 ' Specific action
-                If fromResource.OutputType.Value = LightAndSunblindOutputType.PWM OrElse fromResource.OutputType.Value = LightAndSunblindOutputType.ZeroTo10V Then
+                If fromResource.OutputType.Value = LightAndSunblindOutputType.PWM OrElse fromResource.OutputType.Value = LightAndSunblindOutputType.LightDimming0_10V Then
                     toResource.DimmingManagement.Value = fromResource.DimmingManagement.Value
                     ' BaseValue is copied only when the Bacnet fade time is a
                     ' ScalarWithUnitsProperty. Otherwise the plain Value is copied.
@@ -503,7 +503,7 @@ Namespace Compatibility.IP
             LogManager.GetLogger("PlatformTraceSource").Info("Copying resource '{0}' into resource '{1}'.", fromResource.GetDefaultNameToDisplay(), toResource.GetDefaultNameToDisplay())
             Try
                 ' Specific action
-                If fromResource.OutputType.Value = LightAndSunblindOutputType.PWM OrElse fromResource.OutputType.Value = LightAndSunblindOutputType.ZeroTo10V Then
+                If fromResource.OutputType.Value = LightAndSunblindOutputType.PWM OrElse fromResource.OutputType.Value = LightAndSunblindOutputType.LightDimming0_10V Then
                     toResource.DimmingManagement.Value = fromResource.DimmingManagement.Value
                     ' The ShortStack fade time Value is written into the IP BaseValue, only for
                     ' PWM or 0-10 V outputs.
@@ -608,7 +608,7 @@ Namespace Compatibility.IP
             LogManager.GetLogger("PlatformTraceSource").Info("Copying resource '{0}' into resource '{1}'.", fromResource.GetDefaultNameToDisplay(), toResource.GetDefaultNameToDisplay())
             Try
                 ' Specific action
-                If fromResource.OutputType.Value = LightAndSunblindOutputType.PWM OrElse fromResource.OutputType.Value = LightAndSunblindOutputType.ZeroTo10V Then
+                If fromResource.OutputType.Value = LightAndSunblindOutputType.PWM OrElse fromResource.OutputType.Value = LightAndSunblindOutputType.LightDimming0_10V Then
                     toResource.DimmingManagement.Value = fromResource.DimmingManagement.Value
                     ' The fade time is copied as a plain Value, unlike the Bacnet path, which
                     ' prefers BaseValue.
