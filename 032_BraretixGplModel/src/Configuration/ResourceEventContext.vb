@@ -8,10 +8,10 @@ Public Enum ResourceEventContext
     ResourceActive = 1
     ResourceIndex = 2
 
-    Creation = 3
-    Cut = 4
-    Paste = 5
-    Reset = 6
-    Restore = 7
+    Creation = 4
+    Cut = 5
+    Paste = 6
+    Reset = 7
+    Restore = 8
 End Enum
 End Namespace
