@@ -70,6 +70,8 @@ Namespace Properties
     Forbidden
     Calculated
     Busy
+    Designer
+    Validity
   End Enum
 #End Region
 
