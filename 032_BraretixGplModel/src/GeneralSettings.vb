@@ -37,6 +37,11 @@ Public Class GeneralSettings
     ''' </summary>
     Public Shared Property AddPrefixToNetWorkVariable As Boolean
 
+    ''' <summary>
+    ''' When set, adding monitors to the selected blocks adds none.
+    ''' </summary>
+    Public Shared Property MonitorEqualOnlyOnPort As Boolean
+
 
     ''' <summary>
     ''' Application Directories

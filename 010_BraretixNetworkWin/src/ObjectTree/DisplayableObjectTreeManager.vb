@@ -65,10 +65,13 @@ Public MustInherit Class DisplayableObjectTreeManager
     End Get
   End Property
 
-  Public Overridable ReadOnly Property Image() As System.Drawing.Image Implements IDisplayableObject.Image
+  Public Overridable Property Image() As System.Drawing.Image Implements IDisplayableObject.Image
     Get
-      Return Nothing
+      Return m_Image
     End Get
+    Set(ByVal value As System.Drawing.Image)
+      m_Image = value
+    End Set
   End Property
 
 #Region " Selection "
@@ -332,6 +335,34 @@ Public MustInherit Class DisplayableObjectTreeManager
   End Sub
 #End Region
 
+#Region " Multiple objects batch updates "
+  ''' <summary>
+  ''' A multiple selection object (the sender) starts or finishes copying one change to every
+  ''' selected object.
+  ''' </summary>
+  Public Sub NotifyMultipleObjectsBatchUpdateStarted(ByVal sender As Object, ByVal e As EventArgs)
+    OnMultipleObjectsBatchUpdateStarted(sender, e)
+  End Sub
+
+  Public Sub NotifyMultipleObjectsBatchUpdateFinished(ByVal sender As Object, ByVal e As EventArgs)
+    OnMultipleObjectsBatchUpdateFinished(sender, e)
+  End Sub
+
+  Protected Overridable Sub OnMultipleObjectsBatchUpdateStarted(ByVal sender As Object, ByVal e As EventArgs)
+  End Sub
+
+  Protected Overridable Sub OnMultipleObjectsBatchUpdateFinished(ByVal sender As Object, ByVal e As EventArgs)
+  End Sub
+#End Region
+
+#Region " Unused objects "
+  ''' <summary>
+  ''' Edits the objects under obj that nothing uses; the base manager has none to edit.
+  ''' </summary>
+  Public Overridable Sub OnEditUnusedObjects(ByVal obj As Object)
+  End Sub
+#End Region
+
 #End Region
 
 #Region " Object tree changes management "
@@ -506,6 +537,7 @@ Public MustInherit Class DisplayableObjectTreeManager
 
   Private m_PersistentStateStore As New ObjectStateStore
   Private m_Visible As Boolean = True
+  Private m_Image As System.Drawing.Image
 
 #End Region
 

@@ -380,6 +380,7 @@ Namespace ObjectTree
         Public Sub SuspendUpdate()
             m_UpdateSuspended = True
             OnUpdateSuspended()
+            TreeManager.NotifyMultipleObjectsBatchUpdateStarted(Me, EventArgs.Empty)
         End Sub
 
         Public Sub OnUpdateSuspended()
@@ -390,6 +391,7 @@ Namespace ObjectTree
 
         Public Sub ResumeUpdate()
             m_UpdateSuspended = False
+            TreeManager.NotifyMultipleObjectsBatchUpdateFinished(Me, EventArgs.Empty)
             OnUpdateResumed()
         End Sub
 

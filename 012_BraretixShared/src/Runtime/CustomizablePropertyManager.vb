@@ -217,6 +217,22 @@ Namespace Runtime
       End If
     End Sub
 
+    ''' <summary>
+    ''' Disposes an image a control no longer shows, unless it is a customized value the manager
+    ''' still hands out.
+    ''' </summary>
+    Public Shared Sub DisposeImage(ByVal image As System.Drawing.Image)
+      If image IsNot Nothing AndAlso Not _Values.ContainsValue(image) Then
+        image.Dispose()
+      End If
+    End Sub
+
+    Public Shared Sub DisposeImages(ByVal ParamArray images As System.Drawing.Image())
+      For Each image As System.Drawing.Image In images
+        DisposeImage(image)
+      Next
+    End Sub
+
 #End Region
 
   End Class

@@ -35,5 +35,12 @@ Namespace CodeLibrary
       ''' </summary>
       ''' ----------------------------------------------------------------------
       ToNextResource
+
+      ''' ----------------------------------------------------------------------
+      ''' <summary>
+      ''' Auto increment as the application's toolbar button reads it back: any mode that allows it
+      ''' </summary>
+      ''' ----------------------------------------------------------------------
+      Increment
    End Enum
 End Namespace

@@ -16,6 +16,12 @@ Namespace CustomEnumerations
     ''' Implicit values: ByMemberValue is 0, ByMemberNumber is 1, ByMemberIndex is 2.
     ''' </summary>
     ByMemberIndex
+    ''' <summary>
+    ''' Lookups the enumeration editor shows as columns: the member's own value or range, its index, its number from 1.
+    ''' </summary>
+    Undefined
+    Index
+    [Default]
   End Enum
 
   Public Interface INotifyEnumerationsChanged

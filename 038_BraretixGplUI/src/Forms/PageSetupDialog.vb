@@ -465,6 +465,54 @@ Partial Public Class PageSetupDialog
         LoadPageCustomSize()
     End Sub
 
+    ''' <summary>Init the document page size option with the document's page setup</summary>
+    Private Sub LoadPageSizeOption()
+        Dim docPageInfo As IDrawingDocument = CType(Document, IDrawingDocument)
+        Select Case docPageInfo.PageSetup.PageSizeOption
+            Case PageSizeOptions.AsPrinter
+                SafelyCheckPageSizeOption(optSizeAsPrinter)
+            Case PageSizeOptions.Predefined
+                SafelyCheckPageSizeOption(optSizePredefined)
+            Case PageSizeOptions.Custom
+                SafelyCheckPageSizeOption(optSizeCustom)
+        End Select
+        SelectPagePredefinedSize()
+    End Sub
+
+    ''' <summary>Sets the page size from the selected page size option: the printer's paper, the
+    ''' predefined size in the selected orientation, or the custom width and height</summary>
+    Private Sub GetSelectedPageSize()
+        Select Case True
+            Case optSizeAsPrinter.Checked
+                m_PageSize = New Size(GetPrintPaperWidth(), GetPrintPaperHeight())
+            Case optSizePredefined.Checked
+                If cboPredefined.SelectedIndex < 0 Then Return
+                Dim paper As PaperSize = m_PredefinedPaperSize(cboPredefined.SelectedIndex)
+                m_PageSize = New Size(paper.Width, paper.Height)
+                ApplyPageOrientationToPageSize()
+            Case optSizeCustom.Checked
+                If My.Settings.MeasurementSystem = MeasurementSystem.US Then
+                    m_PageSize = New Size(CInt(GetPixelOnInch(CSng(txtCustomWidth.Text))), CInt(GetPixelOnInch(CSng(txtCustomHeight.Text))))
+                Else
+                    m_PageSize = New Size(CInt(GetPixelOnMillimeter(CSng(txtCustomWidth.Text))), CInt(GetPixelOnMillimeter(CSng(txtCustomHeight.Text))))
+                End If
+        End Select
+    End Sub
+
+    ''' <summary>Turns the page size to the selected orientation; a custom size shows the turned
+    ''' width and height</summary>
+    Private Sub ApplyPageOrientationToPageSize()
+        If optLandscape.Checked = (m_PageSize.Width < m_PageSize.Height) Then
+            m_PageSize = New Size(m_PageSize.Height, m_PageSize.Width)
+            If optSizeCustom.Checked Then
+                Dim currentLock As Boolean = m_IsLocked
+                m_IsLocked = True
+                LoadPageCustomSize()
+                m_IsLocked = currentLock
+            End If
+        End If
+    End Sub
+
     ''' <summary>Tries to find the predefined size corresponding to the page size. Select this item if succeded</summary>
     Private Sub SelectPagePredefinedSize()
         For i As Integer = 0 To m_PredefinedPaperSize.Length - 1
@@ -500,9 +548,9 @@ Partial Public Class PageSetupDialog
     Private Sub LoadPagePrintZoomOption()
         Dim docPageInfo As IDrawingDocument = CType(Document, IDrawingDocument)
         Select Case docPageInfo.PageSetup.PrintZoomOption
-            Case PrintZoomOptions.ZoomToPercentage
+            Case PrintZoomOptions.AdjustToValue
                 optZoomTo.Checked = True
-            Case PrintZoomOptions.FitToPage
+            Case PrintZoomOptions.FitToOnePage
                 optZoomFit.Checked = True
         End Select
     End Sub
@@ -608,7 +656,7 @@ Partial Public Class PageSetupDialog
         If (m_PrintDocument Is Nothing) Then Return
 
         Try
-            If My.Settings.MeasurementSystem = MeasurementSystem.English Then
+            If My.Settings.MeasurementSystem = MeasurementSystem.US Then
                 ' Any text that fails to convert sets all four margins to zero. CInt rounds halves
                 ' to even, so 2.5 becomes 2.
                 m_PrintDocument.DefaultPageSettings.Margins = New Margins(CInt(GetPixelOnInch(CSng(txtLeft.Text))), CInt(GetPixelOnInch(CSng(txtRight.Text))), CInt(GetPixelOnInch(CSng(txtTop.Text))), CInt(GetPixelOnInch(CSng(txtBottom.Text))))
@@ -626,11 +674,11 @@ Partial Public Class PageSetupDialog
 
         Select Case True
             Case optSizeAsPrinter.Checked
-                docPageInfo.PageSetup.PageSizeOption = PageSizeOptions.SameAsPrinter
+                docPageInfo.PageSetup.PageSizeOption = PageSizeOptions.AsPrinter
             Case optSizePredefined.Checked
-                docPageInfo.PageSetup.PageSizeOption = PageSizeOptions.PredefinedSize
+                docPageInfo.PageSetup.PageSizeOption = PageSizeOptions.Predefined
             Case optSizeCustom.Checked
-                docPageInfo.PageSetup.PageSizeOption = PageSizeOptions.CustomSize
+                docPageInfo.PageSetup.PageSizeOption = PageSizeOptions.Custom
         End Select
         docPageInfo.PageSize = m_PageSize
     End Sub
@@ -639,9 +687,9 @@ Partial Public Class PageSetupDialog
         Dim docPageInfo As IDrawingDocument = CType(Document, IDrawingDocument)
         Select Case True
             Case optZoomTo.Checked
-                docPageInfo.PageSetup.PrintZoomOption = PrintZoomOptions.ZoomToPercentage
+                docPageInfo.PageSetup.PrintZoomOption = PrintZoomOptions.AdjustToValue
             Case optZoomFit.Checked
-                docPageInfo.PageSetup.PrintZoomOption = PrintZoomOptions.FitToPage
+                docPageInfo.PageSetup.PrintZoomOption = PrintZoomOptions.FitToOnePage
         End Select
 
         If optZoomFit.Checked = True Then

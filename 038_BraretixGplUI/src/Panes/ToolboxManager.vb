@@ -517,7 +517,7 @@ Public Class ToolboxManager
             Return True
         End If
 
-        If TypeOf obj Is Shapes.Shape Then
+        If TypeOf obj Is Model.Shapes.Shape Then
             Return m_Application.DevicePlatform.IsShapeSupported(CType(obj, Model.Shapes.Shape))
         End If
 

@@ -48,7 +48,7 @@ Namespace UIPlatforms.ResourceViewers.Bacnet
             End If
             Select Case Me.ModuleObjectType
                 Case SmartVueInputType.SpaceTemp
-                    If MyBase.Resource.Project.MeasurementSystem = Network.Data.MeasurementSystem.Imperial Then
+                    If MyBase.Resource.Project.MeasurementSystem = Network.Data.MeasurementSystem.US Then
                         Return New Shapes.Blocks.EngineeringUnitsFormat(Network.Data.Units.EngineeringUnits.DegreesFahrenheit)
                     End If
                     Return New Shapes.Blocks.EngineeringUnitsFormat(Network.Data.Units.EngineeringUnits.DegreesCelsius)

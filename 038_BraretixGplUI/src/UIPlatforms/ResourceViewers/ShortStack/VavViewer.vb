@@ -299,7 +299,7 @@ Public Class SmartVueModuleResourceWrapper : Inherits ResourceWrapper
         If Not smartVueModuleBlock Is Nothing Then
           resourceFormat = smartVueModuleBlock.OutputPorts("SpaceTemp").Format
         Else
-          If MyBase.Resource.Project.MeasurementSystem = Network.Data.MeasurementSystem.Imperial Then
+          If MyBase.Resource.Project.MeasurementSystem = Network.Data.MeasurementSystem.US Then
             resourceFormat = New Shapes.Blocks.EngineeringUnitsFormat(Network.Data.Units.EngineeringUnits.DegreesFahrenheit)
           Else
             resourceFormat = New Shapes.Blocks.EngineeringUnitsFormat(Network.Data.Units.EngineeringUnits.DegreesCelsius)
