@@ -150,6 +150,24 @@ Public Class ObjectBindingHelper
     End Function
 
 
+    ''' <summary>
+    ''' The properties bound to the property editors under a control, in control order; with
+    ''' recurseThroughChildControls, at any depth.
+    ''' </summary>
+    Public Shared Function GetPropertiesFromEditorControl(ByVal fromParent As Control, ByVal recurseThroughChildControls As Boolean) As List(Of Braretix.Shared.Properties.ObjectProperty)
+        Dim result As New List(Of Braretix.Shared.Properties.ObjectProperty)
+        If fromParent Is Nothing Then Return result
+        For Each childCtrl As Control In fromParent.Controls
+            If TypeOf childCtrl Is PropertyEditor AndAlso CType(childCtrl, PropertyEditor).BoundProperty IsNot Nothing Then
+                result.Add(CType(childCtrl, PropertyEditor).BoundProperty)
+            End If
+            If recurseThroughChildControls Then
+                result.AddRange(GetPropertiesFromEditorControl(childCtrl, True))
+            End If
+        Next
+        Return result
+    End Function
+
     Public Shared Function FindPropertyEditorControl(ByVal fromParent As Control, ByVal prop As Braretix.Shared.Properties.ObjectProperty) As PropertyEditor
         Return FindPropertyEditorControl(fromParent, prop, True)
     End Function

@@ -127,6 +127,26 @@ Public MustInherit Class PropertyEditor
 #Region "Properties"
 
     ''' <summary>
+    ''' The label showing the property's name.
+    ''' </summary>
+    <Browsable(False)> _
+    Public ReadOnly Property PropertyNameLabel As Label
+        Get
+            Return lblPropertyName
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' True when the bound property takes its value from a binding.
+    ''' </summary>
+    <Browsable(False)> _
+    Public ReadOnly Property HasIncomingBinding As Boolean
+        Get
+            Return BoundProperty IsNot Nothing AndAlso BoundProperty.HasIncomingBinding
+        End Get
+    End Property
+
+    ''' <summary>
     ''' Gets or sets the bindable property from an object.
     ''' </summary>
     <Browsable(False)> _

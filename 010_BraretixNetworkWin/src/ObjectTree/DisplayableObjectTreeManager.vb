@@ -355,6 +355,46 @@ Public MustInherit Class DisplayableObjectTreeManager
   End Sub
 #End Region
 
+#Region " Selection refresh and services "
+  ''' <summary>
+  ''' Shows the selected objects again: an empty batch update makes the displayer redisplay them
+  ''' when it finishes. Inside a batch update the batch's own end does it.
+  ''' </summary>
+  Public Sub RefreshSelection()
+    If InBatchUpdate Then Return
+    NotifyBatchUpdateStarted(EventArgs.Empty)
+    NotifyBatchUpdateFinished(EventArgs.Empty)
+  End Sub
+
+  ''' <summary>
+  ''' Registers an object offering services (menus, tool tips, mouse events) to the tree's objects.
+  ''' </summary>
+  Public Sub AddService(ByVal service As Object)
+    If Not m_Services.Contains(service) Then
+      m_Services.Add(service)
+    End If
+  End Sub
+#End Region
+
+#Region " Multiple selection replication "
+  ''' <summary>
+  ''' The object the displayer made for the last multiple selection.
+  ''' </summary>
+  Public Property CurrentMultipleSelection As MultipleDisplayableObject
+
+  ''' <summary>
+  ''' Stops and restarts copying a change of one selected object to the others, while the
+  ''' manager itself changes several of them.
+  ''' </summary>
+  Public Sub SuspendMultipleSelectionReplicatePropertyChange()
+    If CurrentMultipleSelection IsNot Nothing Then CurrentMultipleSelection.SuspendReplicatePropertyChange()
+  End Sub
+
+  Public Sub ResumeMultipleSelectionReplicatePropertyChange()
+    If CurrentMultipleSelection IsNot Nothing Then CurrentMultipleSelection.ResumeReplicatePropertyChange()
+  End Sub
+#End Region
+
 #Region " Unused objects "
   ''' <summary>
   ''' Edits the objects under obj that nothing uses; the base manager has none to edit.
@@ -538,6 +578,7 @@ Public MustInherit Class DisplayableObjectTreeManager
   Private m_PersistentStateStore As New ObjectStateStore
   Private m_Visible As Boolean = True
   Private m_Image As System.Drawing.Image
+  Private m_Services As New List(Of Object)
 
 #End Region
 

@@ -32,6 +32,16 @@ Public Class MultipleDisplayableObject : Inherits DisplayableObject
   Public Overridable Sub EndSelection()
   End Sub
 
+  ''' <summary>
+  ''' Stops and restarts copying a change of one selected object to the others; the base object
+  ''' copies nothing.
+  ''' </summary>
+  Public Overridable Sub SuspendReplicatePropertyChange()
+  End Sub
+
+  Public Overridable Sub ResumeReplicatePropertyChange()
+  End Sub
+
 #End Region
 
 #Region " Change Notification "

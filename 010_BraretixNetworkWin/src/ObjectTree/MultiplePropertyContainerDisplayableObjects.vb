@@ -389,6 +389,14 @@ Namespace ObjectTree
             m_EditingProperty = Nothing
         End Sub
 
+        Public Overrides Sub SuspendReplicatePropertyChange()
+            SuspendUpdate()
+        End Sub
+
+        Public Overrides Sub ResumeReplicatePropertyChange()
+            ResumeUpdate()
+        End Sub
+
         Public Sub ResumeUpdate()
             m_UpdateSuspended = False
             TreeManager.NotifyMultipleObjectsBatchUpdateFinished(Me, EventArgs.Empty)

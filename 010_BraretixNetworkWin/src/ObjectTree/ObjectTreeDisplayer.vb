@@ -1397,6 +1397,7 @@ Public Class ObjectTreeDisplayer
             ' Two or more objects are edited through one combined object; it is ended at the start
             ' of the next display or when the form closes.
             m_CurrentMultipleSelection = Me.TreeManager.CreateMultipleSelectionObject(Me.SelectedObjects)
+            Me.TreeManager.CurrentMultipleSelection = m_CurrentMultipleSelection
             m_CurrentMultipleSelection.BeginSelection()
             Me.BuildContextMenuForObject(m_CurrentMultipleSelection, DirectCast(Me.utmMain.Tools("PopupMenuTool"), PopupMenuTool))
             objectInErrorControl = m_CurrentMultipleSelection.GetDisplayControl

@@ -32,6 +32,14 @@ Public Class PropertyContainerDisplayableObject
             Return m_Image
         End Get
     End Property
+    ''' <summary>
+    ''' Whether the bindings of the container's properties can all be removed at once.
+    ''' </summary>
+    Public Overridable ReadOnly Property SupportsRemoveAllBindings As Boolean
+        Get
+            Return m_Container IsNot Nothing
+        End Get
+    End Property
     Public ReadOnly Property Container As Braretix.Shared.Properties.IObjectPropertyContainer
         Get
             Return m_Container
@@ -53,6 +61,10 @@ Public Class PropertyContainerDisplayableObject
     ''' </summary>
     Public Sub New(ByVal parent As IDisplayableObject, ByVal container As Braretix.Shared.Properties.IObjectPropertyContainer)
         Me.New(parent, container, Nothing, True)
+    End Sub
+
+    Public Sub New(ByVal parent As IDisplayableObject, ByVal container As Braretix.Shared.Properties.IObjectPropertyContainer, ByVal allowRename As Boolean)
+        Me.New(parent, container, Nothing, allowRename)
     End Sub
 
     Public Sub New(ByVal parent As IDisplayableObject, ByVal container As Braretix.Shared.Properties.IObjectPropertyContainer, ByVal image As Image)

@@ -9,5 +9,13 @@ Public Enum BindingUpdateMode
     OnTargetChange = 2
     ''' <summary> The mode a new binding gets: update on source changes. </summary>
     [Default] = OnSourceChange
+    ''' <summary>
+    ''' Kept in step whichever side changes.
+    ''' </summary>
+    Forced = OnSourceChange Or OnTargetChange
+    ''' <summary>
+    ''' Updated on any value change, of either side.
+    ''' </summary>
+    UpdateModeValueChange = OnSourceChange Or OnTargetChange
 End Enum
 End Namespace

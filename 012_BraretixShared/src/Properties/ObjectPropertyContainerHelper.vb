@@ -65,5 +65,26 @@ Namespace Properties
 
             Return value
         End Function
+
+        ''' <summary>
+        ''' The properties of a group; with recursive, also the properties under each of them, at
+        ''' any depth.
+        ''' </summary>
+        Public Shared Function GetPropertyGroupProperties(ByVal group As PropertyGroup, ByVal recursive As Boolean) As List(Of ObjectProperty)
+            Dim result As New List(Of ObjectProperty)
+            For Each prop As ObjectProperty In group.Properties
+                AddProperty(result, prop, recursive)
+            Next
+            Return result
+        End Function
+
+        Private Shared Sub AddProperty(ByVal result As List(Of ObjectProperty), ByVal prop As ObjectProperty, ByVal recursive As Boolean)
+            result.Add(prop)
+            If recursive Then
+                For Each child As ObjectProperty In prop.Properties
+                    AddProperty(result, child, True)
+                Next
+            End If
+        End Sub
     End Class
 End Namespace

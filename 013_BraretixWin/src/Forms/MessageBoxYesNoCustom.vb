@@ -52,6 +52,34 @@ Public Class MessageBoxYesNoCustom
             Return dlg.ShowDialog
         End Using
     End Function
+
+    ''' <summary>
+    ''' As the five-argument Show, with a check box under the question (for example "do not ask
+    ''' again"); checkBoxChecked gives its first state and takes its state when the dialog closes.
+    ''' </summary>
+    Public Shared Function Show(ByVal msg As String, _
+                                ByVal windowTitle As String, _
+                                ByVal style As MessageBoxIcon, _
+                                ByVal cancelResult As DialogResult, _
+                                ByVal customButtonName As String, _
+                                ByVal checkBoxText As String, _
+                                ByRef checkBoxChecked As Boolean) As DialogResult
+        Using dlg As MessageBoxYesNoCustom = New MessageBoxYesNoCustom()
+            dlg.CenterToParent()
+            dlg.Text = windowTitle
+            dlg.lblQuestion.Text = msg
+            dlg.Custom_Button.Text = customButtonName
+            dlg.pbIcon.Image = GetIcon(style).ToBitmap
+            dlg.CancelResult = cancelResult
+            Dim checkBox As New CheckBox With {.Text = checkBoxText, .Checked = checkBoxChecked, .Dock = DockStyle.Bottom, .Padding = New Padding(8, 0, 0, 0)}
+            dlg.Controls.Add(checkBox)
+            dlg.Height += checkBox.Height
+            dlg.DialogResult = DialogResult.None
+            Dim result As DialogResult = dlg.ShowDialog
+            checkBoxChecked = checkBox.Checked
+            Return result
+        End Using
+    End Function
     
     Private Shared Function GetIcon(ByVal style As MessageBoxIcon) As Icon
         ' Warning is the default for None and for any unlisted value; Hand, Stop and Exclamation

@@ -35,6 +35,12 @@ Public Enum ResourceMode
     V0V2                            = 2 ^ 29
 
     ''' <summary>
+    ''' The resources of the type may be given new numbers. No file settles the value: it takes
+    ''' the last free bit.
+    ''' </summary>
+    Renumberable                    = 2 ^ 30
+
+    ''' <summary>
     ''' Allows multiple index for the same name of resource
     ''' </summary>
     ''' <remarks>

@@ -43,7 +43,7 @@ Public Class TrendLogView
 
   Protected Overrides Sub PreInitialization()
     Text = "Live Trend Log  [" & m_LiveTrendLogBlock.NamePath & "]"
-    Icon = TrendLogManager.GetIcon(ActionIcon.LiveTrendLog)
+    Icon = CType(TrendLogManager.GetIcon(ActionIcon.LiveTrendLog), Icon)
     TrendLogManager.GroupName = "LiveTrendLog"
     TrendLogManager.SeriesAxisColorSynchronized = True
     UltraStatusBar1.Panels("Message").Text = ""

@@ -54,7 +54,7 @@ Namespace UIPlatforms
 
 
     Public Function EditValue(application As GplApplication, provider As IServiceProvider, limitedResource As ILimitedResource) As Integer Implements ILimitedResourceEditor.EditValue
-      Dim measureGraphics As Graphics = CreateGraphics()
+      Dim measureGraphics As System.Drawing.Graphics = CreateGraphics()
       Dim indexes As List(Of Integer) = application.DevicePlatform.GetAvailableResourceIndexes(CType(limitedResource, Block).Project, limitedResource.ResourceType)
       Dim resourceName As String = Braretix.Gpl.Model.Configuration.ResourceManager.GetResourceDisplayName(limitedResource.ResourceType)
       Items.Clear()

@@ -62,6 +62,8 @@ Public Enum ActionIcon
 
     Hide
 
+    LiveTrendLog
+
 
 End Enum
 

@@ -12,6 +12,17 @@ Public Enum SeriesLineStyle
     ''' </summary>
     [Step]
 
+    ''' <summary>
+    ''' Other names the series' callers use: a solid, continuous, dotted or pointed line is drawn
+    ''' as a Line, marks and points alone as None (the point markers only).
+    ''' </summary>
+    Solid = Line
+    ContinousLine = Line
+    DotLine = Line
+    LineAndPoint = Line
+    Marks = None
+    Point = None
+
 End Enum
 
 End Namespace

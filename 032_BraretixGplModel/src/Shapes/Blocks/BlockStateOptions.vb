@@ -11,6 +11,10 @@ Namespace Shapes.Blocks
     Resource = 16
     PageSetup = 32
     ''' <summary>
+    ''' The block's place on its page. BlockState keeps no place, so restoring with this option alone changes nothing.
+    ''' </summary>
+    Position = 64
+    ''' <summary>
     ''' All = 1 + 2 + 4 + 8 + 32 = 47; Resource (16) is not included, so All does not select it.
     ''' </summary>
     All = (Links + Formats + Visibility + Collapsibility + PageSetup)

@@ -245,7 +245,7 @@ Namespace UIPlatforms.Common
                 creationOptions.UpdateMode = BindingUpdateMode.Forced
                 ' The new variable was initialised from the property just before, so this binding
                 ' is created with FromSource. The existing-variable path uses FromTarget instead.
-                creationOptions.UpdateDirection = BindingUpdateDirection.FromSource
+                creationOptions.UpdateDirection = BindingUpdateDirection.TargetFromSource
                 Project.BindingManager.CreateBinding(newVariable, editor.BoundProperty, creationOptions)
                 'Refresh and notify the project
                 TreeManager.RefreshSelection()
@@ -294,7 +294,7 @@ Namespace UIPlatforms.Common
 
                             Case TypeOf editor Is EnumPropertyEditor,
                                  TypeOf editor Is UnitPropertyEditor
-                                Return DirectCast(var, SimpleVariable).SimpleValueType.Value = SimpleVariableType.Enumeration OrElse
+                                Return DirectCast(var, SimpleVariable).SimpleValueType.Value = SimpleVariableType.Enum OrElse
                                        DirectCast(var, SimpleVariable).SimpleValueType.Value = SimpleVariableType.Numeric
 
                             Case editor.BoundProperty.ValueType.IsEnum,
@@ -323,7 +323,7 @@ Namespace UIPlatforms.Common
                 ' uses FromSource. In both, the variable is passed first as the source and the
                 ' property second as the target. The binding tooltip and Go To Variable read that
                 ' same Source.
-                binding_creation_opts.UpdateDirection = BindingUpdateDirection.FromTarget
+                binding_creation_opts.UpdateDirection = BindingUpdateDirection.SourceFromTarget
                 Project.BindingManager.CreateBinding(selectedVariable, editor.BoundProperty, binding_creation_opts)
                 TreeManager.RefreshSelection()
                 Project.NotifyProjectChanged()
@@ -741,7 +741,7 @@ Namespace UIPlatforms.Common
             'Create the Binding at creation of the VariableGroup !
             Dim creationOptions As BindingCreationOptions = New BindingCreationOptions()
             creationOptions.UpdateMode = BindingUpdateMode.Forced
-            creationOptions.UpdateDirection = BindingUpdateDirection.FromSource
+            creationOptions.UpdateDirection = BindingUpdateDirection.TargetFromSource
             creationOptions.ForceBinding = True
 
             ' Ask for confirmation if existing bindings are removed
@@ -798,7 +798,7 @@ Namespace UIPlatforms.Common
             'Create the Binding at creation of the VariableGroup !
             Dim creationOptions As BindingCreationOptions = New BindingCreationOptions()
             creationOptions.UpdateMode = BindingUpdateMode.Forced
-            creationOptions.UpdateDirection = BindingUpdateDirection.FromTarget
+            creationOptions.UpdateDirection = BindingUpdateDirection.SourceFromTarget
             creationOptions.ForceBinding = True
 
             ' Ask for confirmation if existing bindings are removed

@@ -144,7 +144,7 @@ Public Class VariableCreatorForm
     Dim vComponent As IVariableComponent = TryCast(m_SelectedNode.Tag, IVariableComponent)
     Try
       ' Nothing is created unless the input dialog returns True.
-      If InputDialog.GetData(Of String)("New Folder", String.Format("Enter the name of the new folder to create in '{0}':", Me.m_SelectedNode.Text), newFolderName, "NewGroup") Then
+      If Global.Braretix.Win.Forms.InputDialog.GetData(Of String)("New Folder", String.Format("Enter the name of the new folder to create in '{0}':", Me.m_SelectedNode.Text), newFolderName, "NewGroup") Then
         vi.Name.Value = newFolderName
         If vComponent Is Nothing Then
           m_VariableManager.ChildNodes.Add(vi)

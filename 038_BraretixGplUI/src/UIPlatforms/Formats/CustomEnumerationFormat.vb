@@ -83,7 +83,7 @@ Public Class CustomEnumerationFormat
     Private Sub CustomEnumerationFormat_Load(sender As System.Object, e As System.EventArgs) Handles MyBase.Load
 
         m_EnumerationSelector = New EnumerationSelector
-        m_EnumerationSelector.Application = Application
+        m_EnumerationSelector.Application = m_Application
         m_EnumerationSelector.ScrollBounds = Infragistics.Win.UltraWinTree.ScrollBounds.ScrollToLastItem
         m_EnumerationSelector.LoadTreeView()
         m_EnumerationSelector.Width = UltraComboEditor1.Width
@@ -182,7 +182,7 @@ Public Class CustomEnumerationFormat
 
         Using form As ConfigureCustomEnumerations = New ConfigureCustomEnumerations
 
-            form.Application = Application
+            form.Application = m_Application
             form.NeedEnumerationSelectedForOK = True
 
             ' This preselects the current tree choice in the dialog.

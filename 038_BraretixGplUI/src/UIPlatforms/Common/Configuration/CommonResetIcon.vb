@@ -17,7 +17,7 @@ Namespace UIPlatforms.Common.Configuration
             SyncLock Me.GetType()
                 If Me._DefaultEnabledImage IsNot Nothing Then Exit Sub
 
-                Me._DefaultEnabledImage = Gpl.GplApplication.GetApplicationImage("Reset")
+                Me._DefaultEnabledImage = Gpl.UI.GplApplication.GetApplicationImage("Reset")
                 Me._DefaultDisabledImage = Braretix.Shared.Tools.ImageTools.ConvertToColor(Me._DefaultEnabledImage, DefaultDisabledColor)
                 Me._DefaultErrorImage = Braretix.Shared.Tools.ImageTools.ConvertToColor(Me._DefaultEnabledImage, DefaultErrorColor)
             End SyncLock

@@ -198,7 +198,7 @@ Namespace UIPlatforms.Common.Configuration.ObjectTree
 
         ' Only defined relations whose target is an AdvancedConfigurableResource get a child node.
         ' The DirectCast in AddResourceToDisplayableObjects depends on that filter.
-        If relation.Type = ResourceRelationshipType.Undefined Then Continue For
+        If relation.Type = ResourceRelationshipType.None Then Continue For
 
         Dim advancedConfigurable As AdvancedConfigurableResource = TryCast(relation.ToResource, AdvancedConfigurableResource)
 
@@ -221,7 +221,7 @@ Namespace UIPlatforms.Common.Configuration.ObjectTree
     End Function
 
     Private Sub OnDeleteResource(action As DisplayableObjectAction, obj As IDisplayableObject)
-      Me.DeleteResource(True)
+      Me.Remove(True)
 
     End Sub
 
@@ -402,7 +402,7 @@ Namespace UIPlatforms.Common.Configuration.ObjectTree
       End If
 
       ' Validation only runs when the resource has a device platform.
-      ObjectValidationScope.ValidateFomContext(Me.TreeManager, Me.Resource, Sub() Me.Resource.ValidateConfiguration(Me.Resource.DevicePlatform))
+      Network.Win.ObjectValidationScope.ValidateFomContext(Me.TreeManager, Me.Resource, Sub() Me.Resource.ValidateConfiguration(Me.Resource.DevicePlatform))
 
     End Sub
 

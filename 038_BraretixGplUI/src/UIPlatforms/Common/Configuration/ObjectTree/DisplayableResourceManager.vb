@@ -106,7 +106,7 @@ Namespace UIPlatforms.Common.Configuration.ObjectTree
 		Protected Overridable Sub AddMultipleSelectionActions(actions As DisplayableObjectActionCollection)
 			actions.Add(New DisplayableObjectAction("Delete", "Delete", GplApplication.GetApplicationImage("Delete"), New Action(Of DisplayableObjectAction, IDisplayableObject)(AddressOf OnDeleteObjects)))
 			actions.Add(New DisplayableObjectAction("Format", "Format...", GplApplication.GetApplicationImage("Format"), New Action(Of DisplayableObjectAction, IDisplayableObject)(AddressOf OnObjectsChangeFormat)))
-			actions.Add(New DisplayableObjectAction("AddNewLiveVariables", "Create Live Configuration Variables...", ResourceImageManager.GetResourceImage("AddLiveVariable"), New Action(Of DisplayableObjectAction, IDisplayableObject)(AddressOf OnAddNewLiveVariables), Function(action As DisplayableObjectAction, obj As IDisplayableObject)
+			actions.Add(New DisplayableObjectAction("AddNewLiveVariables", "Create Live Configuration Variables...", CType(ResourceImageManager.GetResourceImage("AddLiveVariable"), Drawing.Image), New Action(Of DisplayableObjectAction, IDisplayableObject)(AddressOf OnAddNewLiveVariables), Function(action As DisplayableObjectAction, obj As IDisplayableObject)
 																																																								Return CanCreateLiveVariableOnMultipleSelection(CType(obj, MultipleDisplayableObject))
 																																																							End Function) With {.BeginGroup = True})
 			actions.Add(New DisplayableObjectAction(BindToExistingConfigurationVariableGroupActionName, BindToExistingConfigurationVariableGroupActionText, GplApplication.GetApplicationImage("BindToVariableGroup"), New Action(Of DisplayableObjectAction, IDisplayableObject)(AddressOf OnMultipleBindExistingConfigVariableGroup), Function(action As DisplayableObjectAction, obj As IDisplayableObject)
@@ -554,11 +554,11 @@ Namespace UIPlatforms.Common.Configuration.ObjectTree
 				Dim keepVariableGroupBindings As Boolean = False
 
 				' The used-resource check only counts users of type ConfigurableResourceComponent.
-				If objectsToDelete.OfType(Of DisplayableResource)().Any(Function(resource As DisplayableResource) DirectCast(resource.Resource, ResourceUsageInfo).GetUsers(Of ConfigurableResourceComponent)(True).Count > 0) Then
+				If objectsToDelete.OfType(Of DisplayableResource)().Any(Function(resource As DisplayableResource) DirectCast(resource.Resource, ResourceUsageInfo).GetUsers(Of Block)(True).Count > 0) Then
 					If Application.DebugActive Then
 						Dim usedResourceMessage = "Can't delete resources that are used in the project while debugging is active."
 
-						If objectsToDelete.OfType(Of DisplayableResource)().Any(Function(resource As DisplayableResource) DirectCast(resource.Resource, ResourceUsageInfo).GetUsers(Of ConfigurableResourceComponent)(True).Count = 0) Then
+						If objectsToDelete.OfType(Of DisplayableResource)().Any(Function(resource As DisplayableResource) DirectCast(resource.Resource, ResourceUsageInfo).GetUsers(Of Block)(True).Count = 0) Then
 							result = MessageBox.Show($"{usedResourceMessage}{Environment.NewLine}{Environment.NewLine}Do you still want to delete unused resources?", ApplicationInformation.ApplicationName, MessageBoxButtons.YesNo, MessageBoxIcon.Question)
 							If result <> DialogResult.Yes Then
 								cancelOperation = True
@@ -582,15 +582,15 @@ Namespace UIPlatforms.Common.Configuration.ObjectTree
 
 					If keepUsedResources Then
 						objectsToDelete.RemoveAll(Function(objectToDelete As IRemovableObject) TypeOf objectToDelete Is DisplayableResource AndAlso
-																										DirectCast(DirectCast(objectToDelete, DisplayableResource).Resource, ResourceUsageInfo).GetUsers(Of ConfigurableResourceComponent)(True).Count > 0)
+																										DirectCast(DirectCast(objectToDelete, DisplayableResource).Resource, ResourceUsageInfo).GetUsers(Of Block)(True).Count > 0)
 					End If
 				End If
 
 				' The variable-binding prompt is skipped once the resource prompt has cancelled.
 				If Not cancelOperation Then
 					If objectsToDelete.OfType(Of DisplayableVariableTreeContainer)().Any(Function(varTreeContainer As DisplayableVariableTreeContainer) (TypeOf varTreeContainer.TreeNodeContainer Is VariableGroup AndAlso
-																																	   VariableGroupBindingHelper.HasOutgoingBindingsChild(varTreeContainer.TreeNodeContainer, True)) OrElse
-																																	   (TypeOf varTreeContainer.TreeNodeContainer Is Variable AndAlso DirectCast(varTreeContainer.TreeNodeContainer, Variable).HasOutgoingBindings)) Then
+																																	   VariableGroupBindingHelper.HasOutgoingBindingsChild(DirectCast(varTreeContainer.TreeNodeContainer, VariableGroup), True)) OrElse
+																																	   (TypeOf varTreeContainer.TreeNodeContainer Is Braretix.Gpl.Model.Configuration.Variables.Variable AndAlso DirectCast(varTreeContainer.TreeNodeContainer, Braretix.Gpl.Model.Configuration.Variables.Variable).IsBound)) Then
 						Dim variableMessage = $"Some variables in the selection contains outgoing bindings.{Environment.NewLine}Deleting these variables will also remove the bindings between these variables and the resources properties using it.{Environment.NewLine}{Environment.NewLine}Choose <Yes> to delete them, <No> to not delete them or <Cancel> to abort the entire delete operation."
 						result = MessageBox.Show(variableMessage, ApplicationInformation.ApplicationName, MessageBoxButtons.YesNoCancel, MessageBoxIcon.Question)
 
@@ -606,10 +606,10 @@ Namespace UIPlatforms.Common.Configuration.ObjectTree
 						If keepVariableGroupBindings Then
 							objectsToDelete.RemoveAll(Function(objectToDelete As IRemovableObject) TypeOf objectToDelete Is DisplayableVariableTreeContainer AndAlso
 																												  TypeOf DirectCast(objectToDelete, DisplayableVariableTreeContainer).TreeNodeContainer Is VariableGroup AndAlso
-																												  VariableGroupBindingHelper.HasOutgoingBindingsChild(DirectCast(objectToDelete, DisplayableVariableTreeContainer).TreeNodeContainer, True))
+																												  VariableGroupBindingHelper.HasOutgoingBindingsChild(DirectCast(DirectCast(objectToDelete, DisplayableVariableTreeContainer).TreeNodeContainer, VariableGroup), True))
 							objectsToDelete.RemoveAll(Function(objectToDelete As IRemovableObject) TypeOf objectToDelete Is DisplayableVariableTreeContainer AndAlso
-																														  TypeOf DirectCast(objectToDelete, DisplayableVariableTreeContainer).TreeNodeContainer Is Variable AndAlso
-																														  DirectCast(DirectCast(objectToDelete, DisplayableVariableTreeContainer).TreeNodeContainer, Variable).HasOutgoingBindings)
+																														  TypeOf DirectCast(objectToDelete, DisplayableVariableTreeContainer).TreeNodeContainer Is Braretix.Gpl.Model.Configuration.Variables.Variable AndAlso
+																														  DirectCast(DirectCast(objectToDelete, DisplayableVariableTreeContainer).TreeNodeContainer, Braretix.Gpl.Model.Configuration.Variables.Variable).IsBound)
 						End If
 
 					End If
