@@ -94,7 +94,7 @@ Public Class Selection
         With Wizard.GetData(Of WizardData)
             ' Reset to Download on every call. This must happen before SelectDevice runs, and it
             ' matches rbDownload, which the designer checks by default.
-            .SynchronizationDirection = SynchronizationDirection.Download 'This member needs to be set before calling the SelectDevice page
+            .SynchronizationDirection = SynchronizationDirection.DownloadToDevice 'This member needs to be set before calling the SelectDevice page
             ' A new temporary manager is created on every call. Only the first call builds
             ' checkboxes from it, because of the m_SelectionDone check below.
             m_TempManager = .SynchronizationManagerCreator.CreateSynchronizationManager(Application.DevicePlatform)
@@ -144,7 +144,7 @@ Public Class Selection
         Dim canMove As Boolean = True
         ' Only moving forward is validated. Previous is always allowed, and the selection is kept
         ' for when the user comes back.
-        If direction = PageChangeDirection.Next Then
+        If direction = PageChangeDirection.Forward Then
             Dim data = m_Wizard.GetData(Of WizardData)
             If rbDownloadMultiple.Checked Then
                 ' Nothing here means the device dialog was cancelled before any valid selection
@@ -198,9 +198,9 @@ Public Class Selection
 
         With m_Wizard.GetData(Of WizardData)
             If rbDownload.Checked OrElse rbDownloadMultiple.Checked Then
-                .SynchronizationDirection = SynchronizationDirection.Download
+                .SynchronizationDirection = SynchronizationDirection.DownloadToDevice
             Else
-                .SynchronizationDirection = SynchronizationDirection.Upload
+                .SynchronizationDirection = SynchronizationDirection.UploadFromDevice
             End If
         End With
 
@@ -313,7 +313,7 @@ Public Class Selection
             If String.Equals(param.Name, "CompileCode", StringComparison.InvariantCultureIgnoreCase) Then
                 ' CompileCode is forced on for Download and off for Upload each time this runs, so
                 ' an earlier user choice is overwritten.
-                param.Value = (m_Wizard.GetData(Of WizardData).SynchronizationDirection = SynchronizationDirection.Download)
+                param.Value = (m_Wizard.GetData(Of WizardData).SynchronizationDirection = SynchronizationDirection.DownloadToDevice)
             End If
 
             'Add parameter

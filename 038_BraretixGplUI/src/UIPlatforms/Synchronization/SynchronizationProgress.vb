@@ -121,7 +121,7 @@ Public Class SynchronizationProgress
 
             ' Repaints the cleared controls before the worker starts.
             Me.FindForm.Update()
-            Wizard.BlockControlButtons(ControlButtons.BackButton Or ControlButtons.NextButton)
+            Wizard.BlockControlButtons(ControlButtons.Previous Or ControlButtons.[Next])
 
             BackgroundWorker1.RunWorkerAsync()
         End If
@@ -134,7 +134,7 @@ Public Class SynchronizationProgress
             Return True
         ElseIf MessageBox.Show("Are you sure you want to cancel the synchronization process?", ApplicationInformation.ApplicationName, MessageBoxButtons.YesNo, MessageBoxIcon.Question) = Windows.Forms.DialogResult.Yes AndAlso Not m_ProcessDone Then
             Wizard.RaiseCloseEventOnCancel = False
-            Wizard.BlockControlButtons(ControlButtons.AllButtons)
+            Wizard.BlockControlButtons(ControlButtons.All)
             BackgroundWorker1.CancelAsync()
             m_HasBeenCancelled = True
             ' The page stays open. The worker stops at the next task, and RunWorkerCompleted
@@ -329,7 +329,7 @@ Public Class SynchronizationProgress
         ' When several devices are read into the database, every other device gets its own
         ' project, loaded from the server in server resolution mode. Otherwise the open project is
         ' used.
-        If wizardData.SendToMultipleDevices AndAlso wizardData.SynchronizationDirection = SynchronizationDirection.FromDevicePlatformToDatabase AndAlso (Not device Is m_Application.DevicePlatform.Device) Then
+        If wizardData.SendToMultipleDevices AndAlso wizardData.SynchronizationDirection = SynchronizationDirection.UploadFromDevice AndAlso (Not device Is m_Application.DevicePlatform.Device) Then
             Using New ProjectResolutionContextInjectionScope(New ProjectResolutionContext(ProjectResolutionMode.Server))
                 deviceProject = devicePlatform.GetProjectFromServer()
             End Using
@@ -393,7 +393,7 @@ Public Class SynchronizationProgress
         If Not manager.ManagesProjectSave Then
             ' Reading from the device saves last, after the data is read. Writing saves first, and
             ' only if the manager supports ShowInDatabase.
-            If wizardData.SynchronizationDirection = SynchronizationDirection.FromDevicePlatformToDatabase Then
+            If wizardData.SynchronizationDirection = SynchronizationDirection.UploadFromDevice Then
                 manager.Tasks.Add(New SynchronizationTaskInfo("Save project to database", AddressOf SaveProject))
             ElseIf manager.IsParameterOptionSupported(SynchronizationParameterOption.ShowInDatabase) Then
                 manager.Tasks.Insert(0, New SynchronizationTaskInfo("Save project to database", AddressOf SaveProject))
@@ -524,7 +524,7 @@ Public Class SynchronizationProgress
 
     Private Sub BackgroundWorker1_RunWorkerCompleted(sender As Object, e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles BackgroundWorker1.RunWorkerCompleted
         ' Back stays blocked after the run.
-        Wizard.UnblockControlButtons(ControlButtons.NextButton Or ControlButtons.CancelButton)
+        Wizard.UnblockControlButtons(ControlButtons.[Next] Or ControlButtons.Cancel)
         ' Passes this page's list itself, not a copy.
         Wizard.GetData(Of WizardData)().DeviceResults = m_DeviceResults
         Wizard.GotoNext()
