@@ -1290,6 +1290,15 @@ Namespace Infragistics.Win.UltraWinTree
             If Sorted Then Sort()
         End Sub
 
+        ''' <summary>Sorts again when the collection asks for a sort; the stand-in tree sorts all its nodes at once.</summary>
+        Public Sub RefreshSort(nodes As TreeNodesCollection)
+            If nodes.Override.Sort = SortType.Ascending OrElse nodes.Override.Sort = SortType.Descending Then
+                Sort()
+            Else
+                RefreshSort()
+            End If
+        End Sub
+
         Protected Overrides Sub OnItemDrag(e As ItemDragEventArgs)
             MyBase.OnItemDrag(e)
             OnSelectionDragStart()
@@ -1304,6 +1313,11 @@ Namespace Infragistics.Win.UltraWinTree
             End Select
         End Sub
         Public Event CellValueChanged As EventHandler(Of CellValueChangedEventArgs)
+
+        ''' <summary>Sets Scrollable back to its default (scroll bars shown when needed).</summary>
+        Public Sub ResetScrollable()
+            Scrollable = True
+        End Sub
     End Class
 
     Public Enum UltraTreeAction

@@ -101,6 +101,33 @@ Public Class BacnetObjectSetValueForm
     'Methods
 #Region "Methods"
 
+    ''' <summary>
+    ''' Shows the editor of the object's kind (binary, multistate, else analog) and the priority
+    ''' row only for points with a priority table, reads the present values from the device and
+    ''' binds the editors to them.
+    ''' </summary>
+    Private Sub BacnetObjectSetValueForm_Load(ByVal sender As Object, ByVal e As EventArgs)
+        Me.Text = m_FormName
+
+        Dim objectType As BacnetObjectType = m_ResourceToEdit.GetObjectType()
+        epeBinary.ProgrammerVisible = (objectType = BacnetObjectType.Binary)
+        epeMultiState.ProgrammerVisible = (objectType = BacnetObjectType.MultiState)
+        npeAnalog.ProgrammerVisible = Not (epeBinary.ProgrammerVisible OrElse epeMultiState.ProgrammerVisible)
+        npeWritePriority.ProgrammerVisible = m_ResourceToEdit.HasPriorityTable()
+
+        If epeBinary.ProgrammerVisible Then
+            BuildBinaryUI()
+        ElseIf epeMultiState.ProgrammerVisible Then
+            BuildMultiStateUI()
+        Else
+            BuildAnalogUI()
+        End If
+
+        ReadValueFromNetwork()
+        FlowLayoutPanel1.ObjectToBind = m_Parameters
+        AdjustFormHeight()
+    End Sub
+
     Private Sub BuildAnalogUI()
 
         If m_ResourceToEdit.Properties.Contains("ObjectUnit") Then
@@ -111,7 +138,7 @@ Public Class BacnetObjectSetValueForm
 
             ' With NoUnits, the designer's DisplayedUnits mode is kept.
             If unit.Id <> EngineeringUnits.NoUnits Then
-                npeAnalog.UnitsDisplayMode = UnitsDisplayMode.BaseUnits
+                npeAnalog.UnitsDisplayMode = UnitsDisplayMode.ShortName
             End If
 
         End If
@@ -128,7 +155,7 @@ Public Class BacnetObjectSetValueForm
             ' when the point has a priority table.
             customEnumNull.NumericValue = Double.NaN
             customEnumNull.MemberName = "Null"
-            customEnumNull.DisplayMode = CustomEnumDisplayMode.Display
+            customEnumNull.DisplayMode = CustomEnumDisplayMode.CustomName
             epeMultiState.CustomEnumItems.Add(customEnumNull)
         End If
 
@@ -143,7 +170,7 @@ Public Class BacnetObjectSetValueForm
                     customEnumItem.NumericValue = .NumericValue
                     customEnumItem.MemberName = .TextValue
                 End With
-                customEnumItem.DisplayMode = CustomEnumDisplayMode.Display
+                customEnumItem.DisplayMode = CustomEnumDisplayMode.CustomName
                 epeMultiState.CustomEnumItems.Add(customEnumItem)
             End If
 
@@ -180,7 +207,7 @@ Public Class BacnetObjectSetValueForm
                         customEnumItem.NumericValue = .NumericValue - 1
                         customEnumItem.MemberName = .TextValue
                     End With
-                    customEnumItem.DisplayMode = CustomEnumDisplayMode.Display
+                    customEnumItem.DisplayMode = CustomEnumDisplayMode.CustomName
                     epeBinary.CustomEnumItems.Add(customEnumItem)
                 End If
             Next
@@ -428,7 +455,7 @@ Public Class BacnetObjectSetValueForm
     Public Class BacnetObjectSetValueParameters
 
         Private m_WritePriority As GenericBacnetProperty(Of Integer) = New GenericBacnetProperty(Of Integer)(Me, "WritePriority", Nothing)
-        Private m_AnalogValue As ScalarWithUnitsProperty = New ScalarWithUnitsProperty(Me, "AnalogValue", ScalarPropertyType.Float)
+        Private m_AnalogValue As ScalarWithUnitsProperty = New ScalarWithUnitsProperty(Me, "AnalogValue", ScalarPropertyType.Real32Bits)
         ''' <summary>
         ''' Holds 0 or 1 for the binary states, and a value above 1 for the Null item.
         ''' </summary>

@@ -69,9 +69,9 @@ Partial Public Class SmartVueSceneConfigurator
                 End If
 
                 ' Registers in any other section still get their handlers but get no tree node.
-                If register.Section = SmartVueRegisterSection.Standard Then
+                If register.Section = SmartVueRegisterSection.StandardRegisters Then
                     AddItemIntoView(register, utwMenu.Nodes("Registers").Nodes("StandardRegisters"), -1, False, False)
-                ElseIf register.Section = SmartVueRegisterSection.[Shared] Then
+                ElseIf register.Section = SmartVueRegisterSection.SharedRegisters Then
                     AddItemIntoView(register, utwMenu.Nodes("Registers").Nodes("SharedRegisters"), -1, False, False)
                 End If
             End If
@@ -112,8 +112,8 @@ Partial Public Class SmartVueSceneConfigurator
 
     Private Sub InitializeTreeViewNodes()
         ' These tags let a register node tell which section it belongs to.
-        utwMenu.Nodes("Registers").Nodes("StandardRegisters").Tag = SmartVueRegisterSection.Standard
-        utwMenu.Nodes("Registers").Nodes("SharedRegisters").Tag = SmartVueRegisterSection.[Shared]
+        utwMenu.Nodes("Registers").Nodes("StandardRegisters").Tag = SmartVueRegisterSection.StandardRegisters
+        utwMenu.Nodes("Registers").Nodes("SharedRegisters").Tag = SmartVueRegisterSection.SharedRegisters
 
         utwMenu.Nodes("SharedOptions").Tag = Resource.Config
         utwMenu.Nodes("CompilationErrors").Visible = False
@@ -369,19 +369,19 @@ Partial Public Class SmartVueSceneConfigurator
         ' as module objects 0 to 2.
         If (currentScene.SceneType = SmartVueSceneType.StText) Then
             Dim scenespace As New CustomEnumItem(m_SceneManager.DefaultRegisters(0))
-            scenespace.DisplayMode = CustomEnumDisplayMode.Hybrid
+            scenespace.DisplayMode = CustomEnumDisplayMode.CustomName
             epeSceneRegisters.CustomEnumItems.Add(scenespace)
 
             ogbSceneParameters.Text = "Display Space Temp Scene"
         ElseIf (currentScene.SceneType = SmartVueSceneType.StRh) Then
             Dim sceneHumidity As New CustomEnumItem(m_SceneManager.DefaultRegisters(1))
-            sceneHumidity.DisplayMode = CustomEnumDisplayMode.Hybrid
+            sceneHumidity.DisplayMode = CustomEnumDisplayMode.CustomName
             epeSceneRegisters.CustomEnumItems.Add(sceneHumidity)
 
             ogbSceneParameters.Text = "Display Relative Humidity Scene"
         ElseIf (currentScene.SceneType = SmartVueSceneType.Co2) Then
             Dim sceneCO2 As New CustomEnumItem(m_SceneManager.DefaultRegisters(2))
-            sceneCO2.DisplayMode = CustomEnumDisplayMode.Hybrid
+            sceneCO2.DisplayMode = CustomEnumDisplayMode.CustomName
             epeSceneRegisters.CustomEnumItems.Add(sceneCO2)
 
             ogbSceneParameters.Text = "Display CO2 Scene"
@@ -394,7 +394,7 @@ Partial Public Class SmartVueSceneConfigurator
         epeSceneRegisters.RefreshValue()
 
         ' Date scenes show their register as read-only.
-        epeSceneRegisters.DisplayMode = CType(IIf(currentScene.SceneType = SmartVueSceneType.StDate, PropertyEditorDisplayMode.[ReadOnly], PropertyEditorDisplayMode.ReadWrite), PropertyEditorDisplayMode)
+        epeSceneRegisters.DisplayMode = CType(IIf(currentScene.SceneType = SmartVueSceneType.StDate, PropertyEditorDisplayMode.[ReadOnly], PropertyEditorDisplayMode.Standard), PropertyEditorDisplayMode)
 
         ' These editors are shared by every scene function, so each visibility is set explicitly;
         ' a normal display shows only the register list and the decimals.

@@ -93,7 +93,7 @@ Partial Public Class BacnetHardwareOutputViewModelConfiguration
       If e.Property Is Me.Resource.SignalType Then
          ' The link depends on the signal type at the time the editor is created. A signal type
          ' change rebuilds the whole panel, which adds or drops the link.
-         If Resource.SignalType.Value = OutputSignalType.FloatingPair Then
+         If Resource.SignalType.Value = OutputSignalType.Floating Then
             CreateFloatingResourceLink(e.Editor)
          End If
       End If
@@ -104,6 +104,22 @@ Partial Public Class BacnetHardwareOutputViewModelConfiguration
          LayoutLogic.SuspendLayout()
 
          Me.BeginInvoke(Sub() BuildUI())
+      End If
+   End Sub
+
+   ''' <summary>
+   ''' Labels the minimum editor; the BACnet outputs have no hand-off-auto thresholds, so the label
+   ''' is always Minimum.
+   ''' </summary>
+   Private Sub UpdateMinimumPropertyEditorDisplayName(editor As PropertyEditor)
+      If editor IsNot Nothing Then
+         editor.PropertyName = "Minimum:"
+      End If
+   End Sub
+
+   Private Sub UpdateMaximumPropertyEditorDisplayName(editor As PropertyEditor)
+      If editor IsNot Nothing Then
+         editor.PropertyName = "Maximum:"
       End If
    End Sub
 
