@@ -84,7 +84,7 @@ Namespace Configuration.IP2
             Return list
         End Function
 
-        Public Function ProvideDeleteRequests() As List(Of IP2ConfigurationRequest)
+        Public Function ProvideDeleteRequests() As List(Of IP2ConfigurationRequest) Implements IIP2Resource.ProvideDeleteRequests
             Dim list As New List(Of IP2ConfigurationRequest)()
             Dim req = CreateDeviceConfigurationDeleteRequest(Me)
             If req IsNot Nothing Then list.Add(req)

@@ -22,7 +22,7 @@ Namespace Configuration.IP2
   ''' Represents an <see cref="IP2Platform"/> BACnet hardware input resource.
   ''' </summary>
   <Serializable>
-  <PlatformInheritedSurrogate>
+  <Platforms.PlatformInheritedSurrogate>
   <IP2DevicePackageRequirement("com.braretix.dcaf.bacnet")>
   <IP2DevicePackageRequirement("com.braretix.dcaf.extensioniomodule")>
   <ResourceBlockInfo(GetType(IP2BacnetHardwareInput))>
@@ -112,7 +112,7 @@ Namespace Configuration.IP2
       End Get
     End Property
 
-    Public ReadOnly Property ConfigurationDataHandler As IP2ResourceConfigurationDataHandler Implements IP2ConfigurableResource.ConfigurationDataHandler
+    Public ReadOnly Property ConfigurationDataHandler As IP2ResourceConfigurationDataHandler Implements IIP2Resource.ConfigurationDataHandler
       Get
         Return m_ConfigurationDataHandler
       End Get
@@ -333,7 +333,7 @@ Namespace Configuration.IP2
       End Get
     End Property
 
-    Public Function GetHardwareId() As String Implements IGfxConfigurableIOObject.GetHardwareId
+    Public Function GetHardwareId() As String
       ' Index is zero-based and the id wraps at 100, for example index 0 gives "1", index 98 gives
       ' "99", index 99 gives "0" and index 100 gives "1" again.
       Return CStr((Me.Index + 1) Mod 100)

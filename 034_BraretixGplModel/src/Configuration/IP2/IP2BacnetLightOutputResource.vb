@@ -263,7 +263,7 @@ Namespace Configuration.IP2
             Return readRequests
         End Function
 
-        Public Function ProvideDeleteRequests() As List(Of IP2ConfigurationRequest)
+        Public Function ProvideDeleteRequests() As List(Of IP2ConfigurationRequest) Implements IIP2Resource.ProvideDeleteRequests
             Dim deleteRequests As New List(Of IP2ConfigurationRequest)
 
             Dim deviceConfigurationDeleteRequest As IP2ConfigurationRequest = Me.CreateDeviceConfigurationDeleteRequest()

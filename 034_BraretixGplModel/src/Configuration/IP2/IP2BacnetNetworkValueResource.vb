@@ -70,7 +70,7 @@ Namespace Configuration.IP2
             m_ConfigurationDataHandler = New IP2ResourceGenericConfigurationDataHandler(Of IP2NetworkValueGfxConfigurationAnalyzer)(Me)
         End Sub
 
-        Protected Sub New(ByVal info As Runtime.Serialization.SerializationInfo, ByVal context As System.Runtime.Serialization.StreamingContext)
+        Protected Sub New(ByVal info As System.Runtime.Serialization.SerializationInfo, ByVal context As System.Runtime.Serialization.StreamingContext)
             MyBase.New(info, context)
 
             ' Recreated after deserialization for the same reason as in the other constructor.

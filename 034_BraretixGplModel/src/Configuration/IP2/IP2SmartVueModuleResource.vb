@@ -126,7 +126,7 @@ Namespace Configuration.IP2
             End Get
         End Property
 
-        Public ReadOnly Property ConfigurationDataHandler As IP2ResourceConfigurationDataHandler
+        Public ReadOnly Property ConfigurationDataHandler As IP2ResourceConfigurationDataHandler Implements IIP2Resource.ConfigurationDataHandler
             Get
                 Return Me.m_ConfigurationDataHandler
             End Get

@@ -87,7 +87,7 @@ Namespace Shapes.Blocks.IP2
 		''' <remarks>
 		'''     Created	02/04/2014 - VER-139
 		''' </remarks>
-		Public ReadOnly Property UseDynamicPortCreation() As Boolean Implements IGenericBlock.UseDynamicPortCreation
+		Public ReadOnly Property UseDynamicPortCreation() As Boolean Implements IDynamicIOBlock.UseDynamicPortCreation
 			Get
 				' Always True: ports are built from the resource instead of being fixed.
 				Return True
@@ -114,7 +114,7 @@ Namespace Shapes.Blocks.IP2
 		''' 	Created	18/08/2015 - Refs #1678
 		'''     1/18/2018 - Refs #3301 - Convert to Flexible resource
 		''' </remarks>
-		Public ReadOnly Property IndexProperty() As LimitedResourceProperty
+		Public ReadOnly Property IndexProperty() As LimitedResourceProperty Implements ILimitedResource.IndexProperty
 			Get
 				' DirectCast throws unless "Index" holds a LimitedResourceProperty, which
 				' CreateProperties adds.
@@ -422,7 +422,7 @@ Namespace Shapes.Blocks.IP2
 		''' <remarks>
 		''' 02/04/2014 - VER-139
 		''' </remarks>
-		Public ReadOnly Property UseDynamicPortCreation() As Boolean Implements IGenericBlock.UseDynamicPortCreation
+		Public ReadOnly Property UseDynamicPortCreation() As Boolean Implements IDynamicIOBlock.UseDynamicPortCreation
 			Get
 				Return True
 			End Get
@@ -448,7 +448,7 @@ Namespace Shapes.Blocks.IP2
 		''' <remarks>
 		''' 	02/04/2014 - Refs#3883
 		''' </remarks>
-		Public ReadOnly Property IndexProperty() As LimitedResourceProperty
+		Public ReadOnly Property IndexProperty() As LimitedResourceProperty Implements ILimitedResource.IndexProperty
 			Get
 				Return DirectCast(Properties(IndexPropertyName), LimitedResourceProperty)
 			End Get

@@ -55,7 +55,7 @@ Namespace Shapes.Blocks.IP2
 
 #Region "Internal Timer"
         <ComponentModel.Browsable(False)> _
-        Public ReadOnly Property InternalTimerResourceIndexProperty() As LimitedResourceProperty Implements Shapes.IInternalTimerUser.InternalTimerResourceIndexProperty
+        Public ReadOnly Property InternalTimerResourceIndexProperty() As LimitedResourceProperty
             Get
                 ' The entry is added in CreateProperties under this exact name. The DirectCast
                 ' throws InvalidCastException if it is ever registered as another property type.
@@ -64,7 +64,7 @@ Namespace Shapes.Blocks.IP2
         End Property
 
         <ComponentModel.Browsable(False)> _
-        Public Property InternalTimerResourceIndex() As Integer Implements Shapes.IInternalTimerUser.InternalTimerResourceIndex
+        Public Property InternalTimerResourceIndex() As Integer Implements Shapes.IInternalTimerUser.InternalTimerIndex
             Get
                 Return CInt(InternalTimerResourceIndexProperty.Value)
             End Get
@@ -76,7 +76,7 @@ Namespace Shapes.Blocks.IP2
         ''' <summary>
         ''' Indicates if the self-resource management feature (ISelfResourceManageable) is enabled or not.
         ''' </summary>
-        Private Property IP2ActuatorControl_ResourceManagementEnabled() As Boolean Implements Shapes.ISelfResourceManageable.ResourceManagementEnabled
+        Private Property IP2ActuatorControl_ResourceManagementEnabled() As Boolean Implements ISelfResourceManageable.ResourceManagementEnabled
             Get
                 ' The property is Private, so this flag can only be read or set through an
                 ' ISelfResourceManageable reference.
