@@ -83,14 +83,14 @@ Namespace Configuration.IP2
     ''' returned unchanged.
     ''' </summary>
     <ValueRepresentation(ValueRepresentation.RangeRepresentation)>
-    Public Overrides ReadOnly Property CovPeriod As PropertyWithUnits(Of Integer)
+    Public Overrides ReadOnly Property CovPeriod As Network.Data.PropertyWithUnits(Of Integer)
       Get
         Return MyBase.CovPeriod
       End Get
     End Property
 
     <ValueRepresentation(ValueRepresentation.RangeRepresentation)>
-    Public Overrides ReadOnly Property CovMinSendTime As PropertyWithUnits(Of Integer)
+    Public Overrides ReadOnly Property CovMinSendTime As Network.Data.PropertyWithUnits(Of Integer)
       Get
         Return MyBase.CovMinSendTime
       End Get
@@ -106,7 +106,7 @@ Namespace Configuration.IP2
       End Get
     End Property
 
-    ReadOnly Property BindingManager As IP2ResourceBindingManager Implements IP2BindingManagementResource.BindingManager
+    ReadOnly Property BindingManager As IP2ResourceBindingManager
       Get
         Return m_BindingManager
       End Get

@@ -57,7 +57,7 @@ Namespace Configuration.IP2
       End Get
     End Property
 
-    <IdentityKeyRelatedProperty>
+    <IdentityKeyRelatedProperty(True)>
     Public Overrides ReadOnly Property ObjectName As ReflectionMemberProperty(Of String)
       Get
         Return MyBase.ObjectName

@@ -103,7 +103,7 @@ Namespace Configuration.IP2
     ''' The runtime type name, so a subclass gets its own identity family rather than sharing this
     ''' one.
     ''' </summary>
-    ReadOnly Property IdentityFamily As String Implements IIdentity.IdentityFamily
+    ReadOnly Property IdentityFamily As String Implements IIdentityKeyProvider.IdentityFamily
       Get
         Return Me.GetType().Name
       End Get

@@ -19,7 +19,7 @@ Namespace Configuration.IP2
   ''' </summary>
 
   <Serializable>
-  <PlatformInheritedSurrogate>
+  <Platforms.PlatformInheritedSurrogate>
   <IP2DevicePackageRequirement("com.braretix.dcaf.subnet", "2.3")>
   <ResourceBlockInfo(GetType(Shapes.Blocks.IP2.IP2GenericExtension))> _
   <PlatformResource(GetType(Platforms.IP2.IP2Platform))>

@@ -129,7 +129,7 @@ Namespace Debug.IP2
 			}
 		End Sub
 
-		Protected Overloads Overrides Sub InternalStartDebugging(project As Project, output As CompilationOutput)
+		Protected Overloads Overrides Sub InternalStartDebugging(project As Project, output As Compilation.CompilationOutput)
 			' A running session is stopped first, so the address map and timer start from a clean
 			' state.
 			If Active Then
