@@ -134,6 +134,9 @@ Public Enum ReferenceAnalysisScope
 
    ''' <summary> The scan scope collects every reference, as Global does. </summary>
    AllRefs = [Global]
+
+   ''' <summary> The scan scope takes every reference found below the analyzed element (IP2 association handler). </summary>
+   Descendants = 2
 End Enum
 
 ''' =======================================================================

@@ -8,7 +8,7 @@ namespace Braretix.Network.Data.Rest.Requests
     /// <summary>
     /// Request-related exception that holds reference to the request and its response.
     /// </summary>
-    internal class RestRequestException : Exception
+    public class RestRequestException : Exception
     {
         private IRestResponse m_Response;
 

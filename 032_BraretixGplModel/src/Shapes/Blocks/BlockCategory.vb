@@ -23,6 +23,10 @@ Namespace Shapes.Blocks
             [Wireless] = 16
             [SmartSensor] = 17
             [Generics] = 18
+            ''' <summary> Categories of the IP2 blocks (values chosen: no file settles them). </summary>
+            [ApplicationSpecificCategory] = 341
+            [IntegratedValue] = 342
+            [Marathon] = 343
             [NotDefined] = 255
             [User] = 1000
         End Enum

@@ -29,7 +29,7 @@ Namespace Configuration.IP2
 #Region "Members"
     Private m_CancellationTokenSource As CancellationTokenSource
     Private m_CancellationToken As CancellationToken
-    Private m_Task As Task
+    Private m_Task As System.Threading.Tasks.Task
     Private m_ModuleId As Integer
 #End Region
 
@@ -71,10 +71,10 @@ Namespace Configuration.IP2
         m_CancellationToken = m_CancellationTokenSource.Token
 
         ' Register a new task (operation)
-        m_Task = Task.Factory.StartNew(worker, m_CancellationToken)
+        m_Task = System.Threading.Tasks.Task.Factory.StartNew(worker, m_CancellationToken)
 
         ' Register an action that will be called in all cases when task completes/terminates.
-        m_Task.ContinueWith(Sub(t As Task)
+        m_Task.ContinueWith(Sub(t As System.Threading.Tasks.Task)
                               DisposeTask()
                             End Sub)
       End SyncLock
@@ -185,7 +185,7 @@ Namespace Configuration.IP2
         WaitForDiscoveryToBeReady(m_CancellationToken)
 
         ' Update discovery status.
-        OnDiscoveryStateChanged(New DiscoveryStateChangedEventArgs With {.Percentage = 0, .State = DiscoveryState.Running})
+        OnDiscoveryStateChanged(New DiscoveryStateChangedEventArgs With {.Percentage = 0, .State = DiscoveryState.InProgress})
 
         Dim discoveryRequest = CreateStartDiscoveryRequest(startParameters)
         ' Checked after each device call so a stop between calls ends the worker before the next
@@ -259,10 +259,10 @@ Namespace Configuration.IP2
           Logger.Trace("WaitForDiscoveryToBeReady (waiting).")
 
           ' Update discovery status.
-          OnDiscoveryStateChanged(New DiscoveryStateChangedEventArgs With {.Percentage = 0, .State = DiscoveryState.Running})
+          OnDiscoveryStateChanged(New DiscoveryStateChangedEventArgs With {.Percentage = 0, .State = DiscoveryState.InProgress})
 
           ' Pause for a while.
-          Task.Delay(1000, cancellationToken).GetAwaiter().GetResult()
+          System.Threading.Tasks.Task.Delay(1000, cancellationToken).GetAwaiter().GetResult()
 
           ' Check module(s) state.
           ready = IsDiscoveryReady()
@@ -291,10 +291,10 @@ Namespace Configuration.IP2
           Logger.Trace("WaitForDiscoveryToFinish (waiting).")
 
           ' Update discovery status.
-          OnDiscoveryStateChanged(New DiscoveryStateChangedEventArgs With {.Percentage = jobState.Progress.Value, .State = DiscoveryState.Running})
+          OnDiscoveryStateChanged(New DiscoveryStateChangedEventArgs With {.Percentage = jobState.Progress.Value, .State = DiscoveryState.InProgress})
 
           ' Pause for a while.
-          Task.Delay(1000, m_CancellationToken).GetAwaiter().GetResult()
+          System.Threading.Tasks.Task.Delay(1000, m_CancellationToken).GetAwaiter().GetResult()
 
           ' Check state.
           jobState = DirectCast(GetJobState(jobId), IP2JobState)

@@ -87,7 +87,7 @@ Namespace Configuration.IP2
     Protected Function OnGetDiscoverType(prop As ObjectProperty) As List(Of PropertyEnumMember)
       Dim list As New List(Of PropertyEnumMember)
 
-      For Each val In [Enum].GetValues(GetType(IP2.DaliDiscoverType))
+      For Each val As DaliDiscoverType In [Enum].GetValues(GetType(IP2.DaliDiscoverType))
         If val <> DaliDiscoverType.Restore AndAlso
            val <> DaliDiscoverType.AbortRestore Then
           list.Add(New PropertyEnumMember(val))

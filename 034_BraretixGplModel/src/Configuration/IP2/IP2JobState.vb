@@ -43,7 +43,7 @@ Public Class IP2JobState
         ElseIf e.Property Is Me.Status Then
             ' Running is True for NotStarted, Waiting and Running. Every other status, including
             ' any added to IP2JobStatus later, makes it False.
-            Me.Running.Value = Me.Status.Value = IP2JobStatus.NotStarted OrElse
+            Me.Running.Value = Me.Status.Value = IP2JobStatus.Idle OrElse
                                 Me.Status.Value = IP2JobStatus.Waiting OrElse
                                 Me.Status.Value = IP2JobStatus.Running
         End If

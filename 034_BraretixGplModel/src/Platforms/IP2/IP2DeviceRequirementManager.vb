@@ -219,14 +219,14 @@ Namespace Platforms.IP2
 					'  2. If all identifiers are numeric it will be parsed as numbers in <major id>.<minor id>.<sub id>
 					' MOD: The Metadata content will be treated as above, but will not respect the normal Semantic Versioning standards as far as Prerelease.
 					' NOTE: The Prerelease will be ignored for versioning and is only used as informative for developers.
-					Dim versionMatch As RegularExpressions.Match
+					Dim versionMatch As Text.RegularExpressions.Match
 					Dim major As Int32 = 0
 					Dim minor As Int32 = 0
 					Dim patch As Int32 = 0
 					Dim subPatch As Int32 = 0
 					' The prerelease group is unnamed and does not affect the result. "2.1.5-rc"
 					' gives 2.1.5.0.
-					versionMatch = RegularExpressions.Regex.Match(packageVersion, "^(?<Major>0|(?:[1-9]\d*))(?:\.(?<Minor>0|(?:[1-9]\d*))(?:\.(?<Patch>0|(?:[1-9]\d*)))?(?:\-([0-9a-zA-Z\.-]+))?(?:\+(?<Meta>[0-9a-zA-Z\.\--]+))?)?$")
+					versionMatch = Text.RegularExpressions.Regex.Match(packageVersion, "^(?<Major>0|(?:[1-9]\d*))(?:\.(?<Minor>0|(?:[1-9]\d*))(?:\.(?<Patch>0|(?:[1-9]\d*)))?(?:\-([0-9a-zA-Z\.-]+))?(?:\+(?<Meta>[0-9a-zA-Z\.\--]+))?)?$")
 					If versionMatch.Success Then
 						If Not String.IsNullOrEmpty(versionMatch.Groups("Major").Value) Then major = CInt(versionMatch.Groups("Major").Value)
 						If Not String.IsNullOrEmpty(versionMatch.Groups("Minor").Value) Then minor = CInt(versionMatch.Groups("Minor").Value)
@@ -234,7 +234,7 @@ Namespace Platforms.IP2
 							' When metadata is present its last two numbers replace the patch.
 							' "2.1.0-beta+7.3" gives 2.1.7.3. If the metadata does not end in two
 							' numbers, patch and revision stay 0.
-							versionMatch = RegularExpressions.Regex.Match(versionMatch.Groups("Meta").Value, "(?<Build>0|(?:[1-9]\d*))\.(?<Revision>0|(?:[1-9]\d*))$")
+							versionMatch = Text.RegularExpressions.Regex.Match(versionMatch.Groups("Meta").Value, "(?<Build>0|(?:[1-9]\d*))\.(?<Revision>0|(?:[1-9]\d*))$")
 							If versionMatch.Success Then
 								If Not String.IsNullOrEmpty(versionMatch.Groups("Build").Value) Then patch = CInt(versionMatch.Groups("Build").Value)
 								If Not String.IsNullOrEmpty(versionMatch.Groups("Revision").Value) Then subPatch = CInt(versionMatch.Groups("Revision").Value)

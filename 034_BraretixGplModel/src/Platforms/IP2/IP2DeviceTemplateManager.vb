@@ -84,7 +84,7 @@ Namespace Platforms.IP2
                 For Each template As DeviceTemplate In DeviceTemplates
                     ' Only non-default templates of type Default are removed. The match on
                     ' ModelType is ordinal and case-sensitive.
-                    If Not SupportedModelTypes.Contains(template.ModelType) AndAlso Not template.IsDefault AndAlso template.Type = DeviceTemplateType.Default Then
+                    If Not SupportedModelTypes.Contains(template.ModelType) AndAlso Not template.IsDefault AndAlso template.Type = DeviceTemplateType.Device Then
                         toBeRemoved.Add(template)
                     End If
                 Next

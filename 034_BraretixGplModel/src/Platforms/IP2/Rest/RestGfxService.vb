@@ -170,7 +170,7 @@ Namespace Platforms.IP2.Rest
 
 #Region "IFileService (partial implementation)"
     Private Sub WriteFile(filePath As String, data() As Byte) Implements IFileService.WriteFile
-      Dim req = New WriteFileRequest(RestAPIServicePath)
+      Dim req = New V2.WriteFileRequest(RestAPIServicePath)
       req.Data = data
       ' The path is split into folder and name. For config\app.bin this gives Path "config" and
       ' FileName "app.bin".
@@ -197,7 +197,7 @@ Namespace Platforms.IP2.Rest
     End Sub
 
     Private Function ReadFile(filePath As String) As Byte() Implements IFileService.ReadFile
-      Dim req = New ReadFileRequest(RestAPIServicePath)
+      Dim req = New V2.ReadFileRequest(RestAPIServicePath)
       req.Path = IO.Path.GetDirectoryName(filePath)
       req.FileName = IO.Path.GetFileName(filePath)
 
@@ -221,7 +221,7 @@ Namespace Platforms.IP2.Rest
     ''' Returns the raw response text unparsed.
     ''' </summary>
     Private Function ListFolder(folderPath As String) As String Implements IFileService.ListFolder
-      Dim req = New ListFolderRequest(RestAPIServicePath)
+      Dim req = New V2.ListFolderRequest(RestAPIServicePath)
       req.Path = folderPath
 
       Try
@@ -239,7 +239,7 @@ Namespace Platforms.IP2.Rest
     End Function
 
     Private Sub DeleteFile(filePath As String) Implements IFileService.DeleteFile
-      Dim req = New DeleteFileRequest(RestAPIServicePath)
+      Dim req = New V2.DeleteFileRequest(RestAPIServicePath)
       ' Unlike read and write, the full path is sent without being split into folder and file
       ' name.
       req.Path = filePath

@@ -211,15 +211,15 @@ Namespace Shapes.Blocks.IP2
             ' FlowError accepts DamperResp only inside the band 1 to 100 and substitutes 10
             ' outside it. The default of 15 lies inside that band, so it is used as given.
             CreateExportedInput("DamperResp", PortType.Numeric, New Point(60, 156))
-            DirectCast(InputPorts("DamperResp"), ExportedInputPort).ConnectionType = ExportedInputConnectionType.NumericSingle
+            DirectCast(InputPorts("DamperResp"), ExportedInputPort).ConnectionType = ExportedInputConnectionType.Optional
             DirectCast(InputPorts("DamperResp"), ExportedInputPort).OptionalValue = 15 '15 seconds
             ' This is the raw feedback. Its value -1 is the marker that NotEqual1 tests to produce
             ' InitComplete.
             CreateExportedInput("DamperFeedback", PortType.Numeric, New Point(648, 120))
             CreateExportedInput("ControlMode", PortType.Numeric, New Point(576, 708))
-            DirectCast(InputPorts("ControlMode"), ExportedInputPort).ConnectionType = ExportedInputConnectionType.NumericSingle
+            DirectCast(InputPorts("ControlMode"), ExportedInputPort).ConnectionType = ExportedInputConnectionType.Optional
             CreateExportedInput("DamperPos", PortType.Numeric, New Point(336, 600))
-            DirectCast(InputPorts("DamperPos"), ExportedInputPort).ConnectionType = ExportedInputConnectionType.NumericSingle
+            DirectCast(InputPorts("DamperPos"), ExportedInputPort).ConnectionType = ExportedInputConnectionType.Optional
             CreateExportedOutput("DamperCmd", PortType.Numeric, New Point(912, 684))
 
             'Composite exported Input/Output
