@@ -144,12 +144,12 @@ Namespace Compatibility.IP2
 				If fromResource.Operation.Value = BacnetIPNetworkValueOperation.Read OrElse fromResource.Operation.Value = BacnetIPNetworkValueOperation.ChangeOfValue Then
 					toResource.ReadMethod.Value = fromResource.ReadMethod.Value
 					Select Case fromResource.ReadMethod.Value
-						Case BacnetIPNetworkValueReadMethod.Polling
+						Case BacnetIPNetworkValueReadMethod.Poll
 							' Every read method carries UpdateInterval into PollInterval; only Cov
 							' also copies ConfirmedCov and CovSubscriptionTime.
 							toResource.PollInterval.Value = fromResource.UpdateInterval.Value
 							Exit Select
-						Case BacnetIPNetworkValueReadMethod.Cov
+						Case BacnetIPNetworkValueReadMethod.SubscribeCOV
 							toResource.ConfirmedCov.Value = fromResource.ConfirmedCov.Value
 							toResource.CovSubscriptionTime.Value = fromResource.CovSubscriptionTime.Value
 							toResource.MaxReceiveTime.Value = fromResource.MaxReceiveTime.Value
@@ -286,10 +286,10 @@ Namespace Compatibility.IP2
 				If toResource.Operation.Value = BacnetIPNetworkValueOperation.Read OrElse toResource.Operation.Value = BacnetIPNetworkValueOperation.ChangeOfValue Then
 					toResource.ReadMethod.Value = fromResource.ReadMethod.Value
 					Select Case toResource.ReadMethod.Value
-						Case BacnetIPNetworkValueReadMethod.Polling
+						Case BacnetIPNetworkValueReadMethod.Poll
 							toResource.UpdateInterval.Value = fromResource.PollInterval.Value
 							Exit Select
-						Case BacnetIPNetworkValueReadMethod.Cov
+						Case BacnetIPNetworkValueReadMethod.SubscribeCOV
 							toResource.ConfirmedCov.Value = fromResource.ConfirmedCov.Value
 							toResource.CovSubscriptionTime.Value = fromResource.CovSubscriptionTime.Value
 							toResource.MaxReceiveTime.Value = fromResource.MaxReceiveTime.Value

@@ -67,7 +67,7 @@ Namespace Configuration.IP2
         ''' </summary>
         <Category(NetworkPropertiesReadDisplayName)>
         <DisplayName("Read method")>
-        <DefaultValue(BacnetIPNetworkValueReadMethod.CovSubscription)>
+        <DefaultValue(BacnetIPNetworkValueReadMethod.SubscribeCOV)>
         <ValueRepresentation(ValueRepresentation.Configured)>
         Public Overridable ReadOnly Property ReadMethod As GenericProperty(Of BacnetIPNetworkValueReadMethod)
             Get
@@ -407,7 +407,7 @@ Namespace Configuration.IP2
         End Sub
 
         Private Sub AssignConfirmedCovAttributes()
-            If ReadMethod.Value = BacnetIPNetworkValueReadMethod.CovSubscription Then
+            If ReadMethod.Value = BacnetIPNetworkValueReadMethod.SubscribeCOV Then
                 ConfirmedCov.AddAttribute(New OperationalAttribute(True))
             Else
                 ConfirmedCov.AddAttribute(New OperationalAttribute(False, PropertyOperationState.NotApplicable))
@@ -415,7 +415,7 @@ Namespace Configuration.IP2
         End Sub
 
         Private Sub AssignCovSubscriptionTimeAttributes()
-            If ReadMethod.Value = BacnetIPNetworkValueReadMethod.CovSubscription Then
+            If ReadMethod.Value = BacnetIPNetworkValueReadMethod.SubscribeCOV Then
                 CovSubscriptionTime.AddAttribute(New OperationalAttribute(True))
             Else
                 CovSubscriptionTime.AddAttribute(New OperationalAttribute(False, PropertyOperationState.NotApplicable))
@@ -433,7 +433,7 @@ Namespace Configuration.IP2
         End Sub
 
         Private Sub AssignMaxReceiveTimeAttributes()
-            If ReadMethod.Value = BacnetIPNetworkValueReadMethod.CovSubscription OrElse ReadMethod.Value = BacnetIPNetworkValueReadMethod.SecureSessionCovSubscription Then
+            If ReadMethod.Value = BacnetIPNetworkValueReadMethod.SubscribeCOV OrElse ReadMethod.Value = BacnetIPNetworkValueReadMethod.SecureSessionCovSubscription Then
                 MaxReceiveTime.AddAttribute(New OperationalAttribute(True))
             Else
                 MaxReceiveTime.AddAttribute(New OperationalAttribute(False, PropertyOperationState.NotApplicable))
