@@ -11,5 +11,10 @@ Namespace Configuration.Common
         ImageOnly
         <Description("Show text only")>
         TextOnly
+        ''' <summary> The IP2 controller shows Values as Description (IP2LcdConverter). </summary>
+        <Description("Show values")>
+        Values
+        <Description("Show description")>
+        Description
     End Enum
 End Namespace
