@@ -317,4 +317,6 @@ Public Enum PropertyIdentifier As System.Int32
   <Asn.AsnMapToPrimitive(Asn.AsnPrimitiveType.UnsignedInteger)> PidRampTime = 1005 'Duration Unsigned integer
   <Asn.AsnMapToPrimitive(Asn.AsnPrimitiveType.Boolean)> PidSaturationTimeLowLimitEnable = 1006 'Boolean 
   <Asn.AsnMapToPrimitive(Asn.AsnPrimitiveType.Boolean)> PidSaturationTimeHighLimitEnable = 1007 'Boolean 
+  ''' <summary> The PID loop deadband an IP2 controller exposes on remote objects; code chosen as the next free vendor code. </summary>
+  <Asn.AsnMapToPrimitive(Asn.AsnPrimitiveType.Real)> LoopDeadband = 1008
 End Enum

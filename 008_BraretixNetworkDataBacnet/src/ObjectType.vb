@@ -98,6 +98,43 @@ Public Enum ObjectType
     ''' Proprietary type (first code of the proprietary range) that an external point's device
     ''' identifier takes when it is not the current device.
     ''' </summary>
+    ''' <summary> The later standard object types, numbered as in the BACnet standard (the IP2 REST paths name them). </summary>
+    <Description("Event Log")> EventLog = 25
+    <Description("Global Group")> GlobalGroup = 26
+    <Description("Trend Log Multiple")> TrendLogMultiple = 27
+    <Description("Load Control")> LoadControl = 28
+    <Description("Structured View")> StructuredView = 29
+    <Description("Access Door")> AccessDoor = 30
+    <Description("Timer")> Timer = 31
+    <Description("Access Credential")> AccessCredential = 32
+    <Description("Access Point")> AccessPoint = 33
+    <Description("Access Rights")> AccessRights = 34
+    <Description("Access User")> AccessUser = 35
+    <Description("Access Zone")> AccessZone = 36
+    <Description("Credential Data Input")> CredentialDataInput = 37
+    <Description("Network Security")> NetworkSecurity = 38
+    <Description("BitString Value")> BitstringValue = 39
+    <Description("CharacterString Value")> CharacterstringValue = 40
+    <Description("Date Pattern Value")> DatePatternValue = 41
+    <Description("Date Value")> DateValue = 42
+    <Description("DateTime Pattern Value")> DatetimePatternValue = 43
+    <Description("DateTime Value")> DatetimeValue = 44
+    <Description("Integer Value")> IntegerValue = 45
+    <Description("Large Analog Value")> LargeAnalogValue = 46
+    <Description("OctetString Value")> OctetstringValue = 47
+    <Description("Positive Integer Value")> PositiveIntegerValue = 48
+    <Description("Time Pattern Value")> TimePatternValue = 49
+    <Description("Time Value")> TimeValue = 50
+    <Description("Notification Forwarder")> NotificationForwarder = 51
+    <Description("Alert Enrollment")> AlertEnrollment = 52
+    <Description("Channel")> Channel = 53
+    <Description("Lighting Output")> LightingOutput = 54
+    <Description("Binary Lighting Output")> BinaryLightingOutput = 55
+    <Description("Network Port")> NetworkPort = 56
+    <Description("Elevator Group")> ElevatorGroup = 57
+    <Description("Escalator")> Escalator = 58
+    <Description("Lift")> Lift = 59
+
     <Description("Module")>
     [Module] = 128
 

@@ -16,5 +16,8 @@ Namespace Configuration.Common
         Values
         <Description("Show description")>
         Description
+        ''' <summary> The IP controller's own About screen, which the IP2 LCD does not offer. </summary>
+        <Description("Show IP information")>
+        IP
     End Enum
 End Namespace

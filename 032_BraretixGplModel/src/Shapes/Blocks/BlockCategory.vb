@@ -27,6 +27,7 @@ Namespace Shapes.Blocks
             [ApplicationSpecificCategory] = 341
             [IntegratedValue] = 342
             [Marathon] = 343
+            [Maintain] = 344
             [NotDefined] = 255
             [User] = 1000
         End Enum

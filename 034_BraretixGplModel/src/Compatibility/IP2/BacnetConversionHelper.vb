@@ -140,7 +140,7 @@ Namespace Compatibility.IP2
 		Private Sub CopyToIP2NetworkPolicyResource(fromResource As BacnetIPNetworkValueResource, toResource As IP2BacnetNetworkPolicyResource)
 			' Read settings are copied only for In or InOut values with Read or ChangeOfValue. An
 			' InOut ChangeOfValue value gets both these and the send settings below.
-			If fromResource.Direction = BacnetIPNetworkValueDirection.[In] OrElse fromResource.Direction = BacnetIPNetworkValueDirection.InOut Then
+			If fromResource.Direction = BacnetIPNetworkValueDirection.Read OrElse fromResource.Direction = BacnetIPNetworkValueDirection.Both Then
 				If fromResource.Operation.Value = BacnetIPNetworkValueOperation.Read OrElse fromResource.Operation.Value = BacnetIPNetworkValueOperation.ChangeOfValue Then
 					toResource.ReadMethod.Value = fromResource.ReadMethod.Value
 					Select Case fromResource.ReadMethod.Value
@@ -163,7 +163,7 @@ Namespace Compatibility.IP2
 				End If
 			End If
 
-			If fromResource.Direction = BacnetIPNetworkValueDirection.Out OrElse fromResource.Direction = BacnetIPNetworkValueDirection.InOut Then
+			If fromResource.Direction = BacnetIPNetworkValueDirection.Write OrElse fromResource.Direction = BacnetIPNetworkValueDirection.Both Then
 				If fromResource.Operation.Value = BacnetIPNetworkValueOperation.Write Then
 					toResource.CovMinSendTime.Value = fromResource.UpdateInterval.Value
 					' CovPeriod is raised to at least CovMinSendTime. For example, CovPeriod 60
@@ -282,7 +282,7 @@ Namespace Compatibility.IP2
 		Private Sub CopyFromIP2NetworkPolicyResource(fromResource As IP2BacnetNetworkPolicyResource, toResource As BacnetIPNetworkValueResource)
 			' Branches on the target's Direction and Operation, which must already hold the copied
 			' and remapped values. This is why it runs after CreateIPNetworkValueResource.
-			If toResource.Direction = BacnetIPNetworkValueDirection.[In] OrElse toResource.Direction = BacnetIPNetworkValueDirection.InOut Then
+			If toResource.Direction = BacnetIPNetworkValueDirection.Read OrElse toResource.Direction = BacnetIPNetworkValueDirection.Both Then
 				If toResource.Operation.Value = BacnetIPNetworkValueOperation.Read OrElse toResource.Operation.Value = BacnetIPNetworkValueOperation.ChangeOfValue Then
 					toResource.ReadMethod.Value = fromResource.ReadMethod.Value
 					Select Case toResource.ReadMethod.Value
@@ -303,7 +303,7 @@ Namespace Compatibility.IP2
 				End If
 			End If
 
-			If toResource.Direction = BacnetIPNetworkValueDirection.Out OrElse toResource.Direction = BacnetIPNetworkValueDirection.InOut Then
+			If toResource.Direction = BacnetIPNetworkValueDirection.Write OrElse toResource.Direction = BacnetIPNetworkValueDirection.Both Then
 				If toResource.Operation.Value = BacnetIPNetworkValueOperation.Write Then
 					' For Write, CovMinSendTime maps back to UpdateInterval, mirroring the forward
 					' conversion. CovPeriod has no counterpart and is dropped.

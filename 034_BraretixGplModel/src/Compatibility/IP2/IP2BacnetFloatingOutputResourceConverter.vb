@@ -80,7 +80,7 @@ Namespace Compatibility.IP2
                 relatedResource.Save()
             End If
             ' The relation is added whether the module was found or just created.
-            project.ResourceManager.AddRelation(relatedResource, toResource, ResourceRelationshipType.IO_MODULE_CONTAINS_CONFIGURABLE_IO)
+            project.ResourceManager.AddRelation(relatedResource, toResource, ResourceRelationshipType.SingleOwnership)
         End Sub
 
         Private Function ConvertFloatingOutputToIP(fromResource As Configuration.IP2.IP2BacnetFloatingOutputResource, project As Project, platform As Platform) As Configuration.IP.BacnetIPFloatingOutputResource
@@ -136,7 +136,7 @@ Namespace Compatibility.IP2
                 relatedResource.ModuleId.Value = Configuration.IP.BacnetIPIOModuleResource.GetDefaultIOModuleId(relatedResource)
                 relatedResource.Save()
             End If
-            project.ResourceManager.AddRelation(relatedResource, toResource, ResourceRelationshipType.IO_MODULE_CONTAINS_CONFIGURABLE_IO)
+            project.ResourceManager.AddRelation(relatedResource, toResource, ResourceRelationshipType.SingleOwnership)
         End Sub
 
     End Class

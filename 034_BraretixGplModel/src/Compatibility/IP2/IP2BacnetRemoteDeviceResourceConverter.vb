@@ -64,7 +64,7 @@ Namespace Compatibility.IP2
 			' Each network value in the range gets an Internal relation to the new device; an
 			' empty range adds none.
 			For Each nv In networkValueResources
-				project.ResourceManager.AddRelation(toResource, nv, ResourceRelationshipType.Internal)
+				project.ResourceManager.AddRelation(toResource, nv, ResourceRelationshipType.SingleOwnership)
 			Next
 		End Sub
 
@@ -97,7 +97,7 @@ Namespace Compatibility.IP2
 			Dim networkValueResources = project.ResourceManager.GetResources(Of BacnetIPNetworkValueResource)(True).Where(Function(nv) nv.Index >= startSerial AndAlso nv.Index <= endSerial)
 
 			For Each nv In networkValueResources
-				project.ResourceManager.AddRelation(toResource, nv, ResourceRelationshipType.Internal)
+				project.ResourceManager.AddRelation(toResource, nv, ResourceRelationshipType.SingleOwnership)
 			Next
 		End Sub
 	End Class

@@ -136,7 +136,7 @@ Namespace Compilation.IP2
             End If
 
             ' Alarm limits are write-only here. Reads come only from the base implementation.
-            If generationMode <> InstructionGenerationMode.Write Then
+            If generationMode <> InstructionGenerationMode.WriteValue Then
                 Return
             End If
 
@@ -177,7 +177,7 @@ Namespace Compilation.IP2
                 Return
             End If
 
-            If generationMode <> InstructionGenerationMode.Write Then
+            If generationMode <> InstructionGenerationMode.WriteValue Then
                 Return
             End If
 
@@ -242,7 +242,7 @@ Namespace Compilation.IP2
             End If
 
             Select Case generationMode
-                Case InstructionGenerationMode.Write
+                Case InstructionGenerationMode.WriteValue
                     Select Case True
 
                         ' InitValue on its own emits no instruction. A VB Select Case does not
@@ -311,7 +311,7 @@ Namespace Compilation.IP2
 
             ' Scene and brightness use the same memory element for reading and for writing. Only
             ' the instruction code changes between the two.
-            If generationMode = InstructionGenerationMode.Write Then
+            If generationMode = InstructionGenerationMode.WriteValue Then
                 Select Case True
                     Case port Is leds.SceneInput
                         MyBase.Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushData, "Push " & leds.Index & " to specify the index of the element to write.",
@@ -373,7 +373,7 @@ Namespace Compilation.IP2
                 Return
             End If
 
-            If generationMode <> InstructionGenerationMode.Write Then
+            If generationMode <> InstructionGenerationMode.WriteValue Then
                 Return
             End If
 
@@ -428,7 +428,7 @@ Namespace Compilation.IP2
                 Return
             End If
 
-            If generationMode = InstructionGenerationMode.Write Then
+            If generationMode = InstructionGenerationMode.WriteValue Then
                 MyBase.Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushData, "Push " & resource.Index & " to specify the index of the element to write.",
                     {New IPDataParameter(resource.Index)}))
                 MyBase.Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.WriteResourceProperty, "Write the control numeric variable value",
@@ -460,7 +460,7 @@ Namespace Compilation.IP2
             Dim resource = CType(node.Block, IP2GenericBacnetHardwareInput)
 
             ' Only Write mode adds alarm instructions, and other modes end after the base call.
-            If generationMode <> InstructionGenerationMode.Write Then
+            If generationMode <> InstructionGenerationMode.WriteValue Then
                 Return
             End If
 
@@ -488,7 +488,7 @@ Namespace Compilation.IP2
 
             Dim resource = CType(node.Block, IP2GenericBacnetHardwareOutput)
 
-            If generationMode <> InstructionGenerationMode.Write Then
+            If generationMode <> InstructionGenerationMode.WriteValue Then
                 Return
             End If
 
@@ -521,7 +521,7 @@ Namespace Compilation.IP2
 
             Dim resource = CType(node.Block, IP2GenericBacnetAnalogValue)
 
-            If generationMode <> InstructionGenerationMode.Write Then
+            If generationMode <> InstructionGenerationMode.WriteValue Then
                 Return
             End If
 
@@ -584,7 +584,7 @@ Namespace Compilation.IP2
 
             ' Alarm values are only written. In every other mode this override adds nothing after
             ' the base call.
-            If generationMode <> InstructionGenerationMode.Write Then
+            If generationMode <> InstructionGenerationMode.WriteValue Then
                 Return
             End If
 
@@ -685,7 +685,7 @@ Namespace Compilation.IP2
 
             ' Multi-sensor outputs are only read. A write to this block adds nothing beyond the
             ' base call.
-            If generationMode = InstructionGenerationMode.Read Then
+            If generationMode = InstructionGenerationMode.ReadValue Then
 
                 Select Case True
 
@@ -762,7 +762,7 @@ Namespace Compilation.IP2
 
             ' Internal sensors are read-only. In Write mode the port is still validated, but no
             ' instruction is added.
-            If generationMode = InstructionGenerationMode.Read Then
+            If generationMode = InstructionGenerationMode.ReadValue Then
                 MyBase.Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushData, "Push " & sensor.Id & " to specify the index of the element to read.",
                     {New IPDataParameter(sensor.Id)}))
                 MyBase.Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.ReadResourceProperty, "Read the sensor value.",

@@ -207,7 +207,7 @@ Namespace Configuration.IP2
     Protected Overrides Sub NotifyRelationAdded(relation As ResourceRelationship)
       MyBase.NotifyRelationAdded(relation)
 
-      If TypeOf relation.FromResource Is IP2BacnetIOModuleResource AndAlso relation.Type = ResourceRelationshipType.RuntimeObject Then
+      If TypeOf relation.FromResource Is IP2BacnetIOModuleResource AndAlso relation.Type = ResourceRelationshipType.SingleOwnership Then
         Me.TryRefreshBinding(BacnetHardwareIOBindingName)
       End If
     End Sub
@@ -223,10 +223,10 @@ Namespace Configuration.IP2
       ' attribute on Default is removed even if Add was requested.
       If (New IP.BacnetIPInputSignalInterpretation() {BacnetIPInputSignalInterpretation.ShortTimer, BacnetIPInputSignalInterpretation.LongTimer}.Contains(Me.SignalInterpretation.Value)) OrElse Not Me.CheckOutOfRange.Value Then
         '   do not add if no out of range is defined in the configuration, or if range should not be used
-        effectiveAction = ConfigurationAction.Remove
+        effectiveAction = ConfigurationAction.Reset
       End If
       Using batchUpdateScope = PropertyAttributeBatchUpdateScope.Acquire(Me)
-        If effectiveAction = ConfigurationAction.Add Then
+        If effectiveAction = ConfigurationAction.Assign Then
           ' Minimum and Maximum are converted to Double for the range attribute.
           batchUpdateScope.BatchUpdater.QueuePropertyAttributeAddition(Me.Default, New RangeAttribute(CDbl(Me.Minimum.Value), CDbl(Me.Maximum.Value), True))
         Else

@@ -209,7 +209,7 @@ Namespace Configuration.IP2
         Protected Overrides Sub NotifyRelationAdded(relation As ResourceRelationship)
             MyBase.NotifyRelationAdded(relation)
 
-            If TypeOf relation.FromResource Is IP2BacnetIOModuleResource AndAlso relation.Type = ResourceRelationshipType.Child Then
+            If TypeOf relation.FromResource Is IP2BacnetIOModuleResource AndAlso relation.Type = ResourceRelationshipType.SingleOwnership Then
                 Me.TryRefreshBinding(BacnetHardwareIOBindingName)
             End If
         End Sub

@@ -208,7 +208,7 @@ Namespace Configuration.IP2
 
       ' Only a container relation from a light and sunblind module triggers the refresh, because
       ' that is when the module number becomes available.
-      If TypeOf relation.FromResource Is IP2BacnetLightAndSunblindModuleResource AndAlso relation.Type = ResourceRelationshipType.ContainerForResource Then
+      If TypeOf relation.FromResource Is IP2BacnetLightAndSunblindModuleResource AndAlso relation.Type = ResourceRelationshipType.SingleOwnership Then
         TryRefreshBinding(BacnetLightSunblindInputBindingName)
         TryRefreshBinding(BacnetLightSunblindInputReliabilityBindingName)
       End If

@@ -205,7 +205,7 @@ Namespace Configuration.IP2
             MyBase.NotifyRelationAdded(relation)
             ' Only a light and sunblind module becoming the runtime parent triggers a refresh.
             ' That is the moment the module check in TryRefreshBinding starts to pass.
-            If TypeOf relation.FromResource Is IP2BacnetLightAndSunblindModuleResource AndAlso relation.Type = ResourceRelationshipType.RuntimeParent Then
+            If TypeOf relation.FromResource Is IP2BacnetLightAndSunblindModuleResource AndAlso relation.Type = ResourceRelationshipType.SingleOwnership Then
                 TryRefreshBinding(BacnetLightOutputBindingName)
                 TryRefreshBinding(BacnetLightOutputReliabilityBindingName)
             End If

@@ -420,7 +420,7 @@ Namespace Configuration.IP2
             ' Resets Policy to -1 only when the referenced policy is removed with an Undefined
             ' context. This is skipped during deserialization and for removals from a
             ' TemporaryProject, so that transient removals do not drop the reference.
-            If e.Context = ResourceEventContext.Undefined AndAlso Not InDeserializationProcess Then
+            If e.Context = ResourceEventContext.ResourceCollection AndAlso Not InDeserializationProcess Then
                 Dim rs = TryCast(e.Resource, IP2BacnetNetworkPolicyResource)
                 If Not rs Is Nothing AndAlso CType(rs, ResourceUsageInfo).Index = Policy.Value AndAlso Not TypeOf CType(rs, ResourceUsageInfo).Project Is TemporaryProject Then
                     Policy.FastSetValue(-1)
@@ -804,7 +804,7 @@ Namespace Configuration.IP2
 
             Dim policyRes = GetNetworkPolicyResource(index)
             If Not policyRes Is Nothing Then
-                ResourceManager.AddRelation(Me, policyRes, ResourceRelationshipType.Synchronization)
+                ResourceManager.AddRelation(Me, policyRes, ResourceRelationshipType.Association)
             End If
         End Sub
 
@@ -1213,7 +1213,7 @@ Namespace Configuration.IP2
             PropertyIdentifier.EventTimeStamps,
             PropertyIdentifier.LogBuffer,
             PropertyIdentifier.LogDeviceObjectProperty,
-            PropertyIdentifier.Enable,
+            PropertyIdentifier.LogEnable,
             PropertyIdentifier.LogInterval,
             PropertyIdentifier.MaximumValue,
             PropertyIdentifier.MinimumValue,
@@ -1274,13 +1274,13 @@ Namespace Configuration.IP2
             PropertyIdentifier.ValueChangeTime,
             PropertyIdentifier.EventDetectionEnable,
             PropertyIdentifier.CovMinSendTime,
-            PropertyIdentifier.TimeToNextState,
-            PropertyIdentifier.NextState,
-            PropertyIdentifier.SaturationTime,
-            PropertyIdentifier.CovMaxSendTime,
-            PropertyIdentifier.RampTime,
-            PropertyIdentifier.SaturationLowLimitEnable,
-            PropertyIdentifier.SaturationHighLimitEnable,
+            PropertyIdentifier.ScheduleTimeToNextState,
+            PropertyIdentifier.ScheduleNextState,
+            PropertyIdentifier.PidSaturationTime,
+            PropertyIdentifier.CustomCovPeriod,
+            PropertyIdentifier.PidRampTime,
+            PropertyIdentifier.PidSaturationTimeLowLimitEnable,
+            PropertyIdentifier.PidSaturationTimeHighLimitEnable,
             PropertyIdentifier.LoopDeadband
         }
 

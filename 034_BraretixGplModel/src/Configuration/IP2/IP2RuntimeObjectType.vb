@@ -83,5 +83,10 @@ Namespace Configuration.IP2
         InternalSensor
         <IP2DeviceCollectionName("led-lights")>
         LedLights
+        ''' <summary> The control numeric arrays and their sorted views (collection names follow numeric-variables). </summary>
+        <IP2DeviceCollectionName("numeric-arrays")>
+        NumericArray
+        <IP2DeviceCollectionName("sort-numeric-arrays")>
+        SortNumericArray
     End Enum
 End Namespace

@@ -214,7 +214,7 @@ Namespace Configuration.IP2
             MyBase.NotifyRelationAdded(relation)
             'Add and setup the bindings when the smartVueModuleResource is related!
             If TypeOf relation.FromResource Is IP2SmartVueModuleResource _
-            AndAlso relation.Type = ResourceRelationshipType.ContainedIn Then
+            AndAlso relation.Type = ResourceRelationshipType.Association Then
                 TryRefreshBinding(BacnetSmartVueInputBindingName)
                 TryRefreshBinding(BacnetSmartVueInputReliabilityBindingName)
             End If

@@ -143,7 +143,7 @@ Namespace Configuration.IP2
     ''' are ignored, so discarding a temporary copy keeps the selection.
     ''' </summary>
     Private Sub OnResourceRemoved(ByVal sender As Object, ByVal e As ResourceEventArgs)
-      If e.Context = ResourceEventContext.Remove AndAlso Not Me.InDeserializationProcess Then
+      If e.Context = ResourceEventContext.ResourceCollection AndAlso Not Me.InDeserializationProcess Then
         Dim arrayResource = TryCast(e.Resource, IP2ControlNumericArrayResource)
         If arrayResource IsNot Nothing AndAlso arrayResource.Index = Me.Array.Value AndAlso Not TypeOf arrayResource.Project Is TemporaryProject Then
           Me.Array.FastSetValue(-1)
@@ -240,7 +240,7 @@ Namespace Configuration.IP2
       If Me.ResourceManager IsNot Nothing Then
         Dim arrayResource As IP2ControlNumericArrayResource = GetArrayResource(index)
         If arrayResource IsNot Nothing Then
-          Me.ResourceManager.AddRelation(Me, arrayResource, ResourceRelationshipType.Directional)
+          Me.ResourceManager.AddRelation(Me, arrayResource, ResourceRelationshipType.Association)
         End If
       End If
     End Sub

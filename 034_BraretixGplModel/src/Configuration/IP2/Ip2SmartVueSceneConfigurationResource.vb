@@ -317,9 +317,9 @@ Namespace Configuration.IP2
             Select Case register.Section
                 Case SmartVueRegisterSection.DefaultRegisters
                     Return "default-registers"
-                Case SmartVueRegisterSection.LocalRegisters
+                Case SmartVueRegisterSection.StandardRegisters
                     Return "local-registers"
-                Case SmartVueRegisterSection.GlobalRegisters
+                Case SmartVueRegisterSection.SharedRegisters
                     Return "global-registers"
                 Case SmartVueRegisterSection.ConstantRegisters
                     Return "constant-registers"

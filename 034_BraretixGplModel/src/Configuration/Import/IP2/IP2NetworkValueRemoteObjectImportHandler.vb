@@ -313,7 +313,7 @@ Namespace Configuration.Import.IP2
         End If
         ' Adds the relation only when none exists, so a reimport does not add it twice.
         If resEx.GetRemoteDeviceResource Is Nothing Then
-          Project.ResourceManager.AddRelation(remoteRes, res, ResourceRelationshipType.Ascendant)
+          Project.ResourceManager.AddRelation(remoteRes, res, ResourceRelationshipType.SingleOwnership)
         End If
         resEx.DeviceDisplayName.Value = remoteRes.Name
         res.Name = importInfoEx.Name
