@@ -120,7 +120,7 @@ Namespace Configuration.IP
         ''' </summary>
         Protected Overrides ReadOnly Property ConfigurableObjectTypes As ObjectType()
             Get
-                Return New ObjectType() {Braretix.Network.Data.Bacnet.ObjectType.MULTI_STATE_INPUT, Braretix.Network.Data.Bacnet.ObjectType.BINARY_INPUT, CType(0, Braretix.Network.Data.Bacnet.ObjectType)}
+                Return New ObjectType() {Braretix.Network.Data.Bacnet.ObjectType.MultiStateInput, Braretix.Network.Data.Bacnet.ObjectType.BinaryInput, CType(0, Braretix.Network.Data.Bacnet.ObjectType)}
             End Get
         End Property
 
@@ -132,9 +132,9 @@ Namespace Configuration.IP
         Public Overrides ReadOnly Property ObjectType As ObjectType
             Get
                 If Me.SignalInterpretation.Value = BacnetIPInputSignalInterpretation.MultiLevel Then
-                    Return Braretix.Network.Data.Bacnet.ObjectType.MULTI_STATE_INPUT
+                    Return Braretix.Network.Data.Bacnet.ObjectType.MultiStateInput
                 ElseIf Me.SignalInterpretation.Value = BacnetIPInputSignalInterpretation.Digital Then
-                    Return Braretix.Network.Data.Bacnet.ObjectType.BINARY_INPUT
+                    Return Braretix.Network.Data.Bacnet.ObjectType.BinaryInput
                 Else
                     Return CType(0, Braretix.Network.Data.Bacnet.ObjectType)
                 End If
@@ -1683,8 +1683,8 @@ Namespace Configuration.IP
                                 Me.Offset.SetBaseUnits(UnitsManager.GetUnit(EngineeringUnits.DeltaDegreesCelsius))
                             ElseIf Me.ObjectUnit.Value = EngineeringUnits.DegreesFahrenheit Then
                                 Me.Offset.SetBaseUnits(UnitsManager.GetUnit(EngineeringUnits.DeltaDegreesFahrenheit))
-                            ElseIf Me.ObjectUnit.Value = EngineeringUnits.KelvinDegrees Then
-                                Me.Offset.SetBaseUnits(UnitsManager.GetUnit(EngineeringUnits.DeltaKelvinDegrees))
+                            ElseIf Me.ObjectUnit.Value = EngineeringUnits.DegreesKelvin Then
+                                Me.Offset.SetBaseUnits(UnitsManager.GetUnit(EngineeringUnits.DeltaDegreesKelvin))
                             Else
                                 Me.Offset.SetBaseUnits(UnitFromObject)
                             End If
@@ -2470,20 +2470,20 @@ Namespace Configuration.IP
         Private Sub AssignResourceFormatLookupMethod()
             Select Case True
                 Case TypeOf Me.ResourceFormat Is BooleanFormat
-                    Dim lookupMethod As EnumLookupMethod = EnumLookupMethod.Default
+                    Dim lookupMethod As EnumLookupMethod = EnumLookupMethod.ByMemberValue
                     If Me.SignalInterpretation.Value = BacnetIPInputSignalInterpretation.MultiLevel Then
-                        lookupMethod = EnumLookupMethod.Index
+                        lookupMethod = EnumLookupMethod.ByMemberNumber
                     End If
 
                     CType(Me.ResourceFormat, BooleanFormat).LookupMethod = lookupMethod
                 Case TypeOf Me.ResourceFormat Is EnumFormat
-                    Dim lookupMethod As EnumLookupMethod = EnumLookupMethod.Default
+                    Dim lookupMethod As EnumLookupMethod = EnumLookupMethod.ByMemberValue
                     If Me.SignalInterpretation.Value = BacnetIPInputSignalInterpretation.MultiLevel Then
-                        lookupMethod = EnumLookupMethod.Index
+                        lookupMethod = EnumLookupMethod.ByMemberNumber
                     End If
 
                     If Me.SignalInterpretation.Value = BacnetIPInputSignalInterpretation.Digital Then
-                        lookupMethod = EnumLookupMethod.Boolean
+                        lookupMethod = EnumLookupMethod.ByMemberIndex
                     End If
 
                     CType(Me.ResourceFormat, EnumFormat).LookupMethod = lookupMethod
