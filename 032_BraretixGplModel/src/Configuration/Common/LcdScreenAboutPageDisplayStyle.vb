@@ -17,5 +17,13 @@ Namespace Configuration.Common
         TextLeftImageRight = 4
         <Description("Custom")>
         Custom = 5
+        ''' <summary> The IP2 controller shows Values as Description (IP2LcdConverter). </summary>
+        <Description("Show values")>
+        Values
+        <Description("Show description")>
+        Description
+        ''' <summary> The IP controller's own About screen, which the IP2 LCD does not offer. </summary>
+        <Description("Show IP information")>
+        IP
     End Enum
 End Namespace

@@ -23,6 +23,11 @@ Namespace Shapes.Blocks
             [Wireless] = 16
             [SmartSensor] = 17
             [Generics] = 18
+            ''' <summary> Categories of the IP2 blocks (values chosen: no file settles them). </summary>
+            [ApplicationSpecificCategory] = 341
+            [IntegratedValue] = 342
+            [Marathon] = 343
+            [Maintain] = 344
             [NotDefined] = 255
             [User] = 1000
         End Enum
