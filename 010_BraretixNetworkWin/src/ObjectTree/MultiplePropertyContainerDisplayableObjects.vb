@@ -380,6 +380,7 @@ Namespace ObjectTree
         Public Sub SuspendUpdate()
             m_UpdateSuspended = True
             OnUpdateSuspended()
+            TreeManager.NotifyMultipleObjectsBatchUpdateStarted(Me, EventArgs.Empty)
         End Sub
 
         Public Sub OnUpdateSuspended()
@@ -388,8 +389,17 @@ Namespace ObjectTree
             m_EditingProperty = Nothing
         End Sub
 
+        Public Overrides Sub SuspendReplicatePropertyChange()
+            SuspendUpdate()
+        End Sub
+
+        Public Overrides Sub ResumeReplicatePropertyChange()
+            ResumeUpdate()
+        End Sub
+
         Public Sub ResumeUpdate()
             m_UpdateSuspended = False
+            TreeManager.NotifyMultipleObjectsBatchUpdateFinished(Me, EventArgs.Empty)
             OnUpdateResumed()
         End Sub
 

@@ -22,7 +22,7 @@ Namespace Configuration.IP2
   ''' Represents an <see cref="IP2Platform"/> BACnet hardware input resource.
   ''' </summary>
   <Serializable>
-  <PlatformInheritedSurrogate>
+  <Platforms.PlatformInheritedSurrogate>
   <IP2DevicePackageRequirement("com.braretix.dcaf.bacnet")>
   <IP2DevicePackageRequirement("com.braretix.dcaf.extensioniomodule")>
   <ResourceBlockInfo(GetType(IP2BacnetHardwareInput))>
@@ -83,14 +83,14 @@ Namespace Configuration.IP2
     ''' returned unchanged.
     ''' </summary>
     <ValueRepresentation(ValueRepresentation.RangeRepresentation)>
-    Public Overrides ReadOnly Property CovPeriod As PropertyWithUnits(Of Integer)
+    Public Overrides ReadOnly Property CovPeriod As Network.Data.PropertyWithUnits(Of Integer)
       Get
         Return MyBase.CovPeriod
       End Get
     End Property
 
     <ValueRepresentation(ValueRepresentation.RangeRepresentation)>
-    Public Overrides ReadOnly Property CovMinSendTime As PropertyWithUnits(Of Integer)
+    Public Overrides ReadOnly Property CovMinSendTime As Network.Data.PropertyWithUnits(Of Integer)
       Get
         Return MyBase.CovMinSendTime
       End Get
@@ -106,13 +106,13 @@ Namespace Configuration.IP2
       End Get
     End Property
 
-    ReadOnly Property BindingManager As IP2ResourceBindingManager Implements IP2BindingManagementResource.BindingManager
+    ReadOnly Property BindingManager As IP2ResourceBindingManager
       Get
         Return m_BindingManager
       End Get
     End Property
 
-    Public ReadOnly Property ConfigurationDataHandler As IP2ResourceConfigurationDataHandler Implements IP2ConfigurableResource.ConfigurationDataHandler
+    Public ReadOnly Property ConfigurationDataHandler As IP2ResourceConfigurationDataHandler Implements IIP2Resource.ConfigurationDataHandler
       Get
         Return m_ConfigurationDataHandler
       End Get
@@ -207,7 +207,7 @@ Namespace Configuration.IP2
     Protected Overrides Sub NotifyRelationAdded(relation As ResourceRelationship)
       MyBase.NotifyRelationAdded(relation)
 
-      If TypeOf relation.FromResource Is IP2BacnetIOModuleResource AndAlso relation.Type = ResourceRelationshipType.RuntimeObject Then
+      If TypeOf relation.FromResource Is IP2BacnetIOModuleResource AndAlso relation.Type = ResourceRelationshipType.SingleOwnership Then
         Me.TryRefreshBinding(BacnetHardwareIOBindingName)
       End If
     End Sub
@@ -223,10 +223,10 @@ Namespace Configuration.IP2
       ' attribute on Default is removed even if Add was requested.
       If (New IP.BacnetIPInputSignalInterpretation() {BacnetIPInputSignalInterpretation.ShortTimer, BacnetIPInputSignalInterpretation.LongTimer}.Contains(Me.SignalInterpretation.Value)) OrElse Not Me.CheckOutOfRange.Value Then
         '   do not add if no out of range is defined in the configuration, or if range should not be used
-        effectiveAction = ConfigurationAction.Remove
+        effectiveAction = ConfigurationAction.Reset
       End If
       Using batchUpdateScope = PropertyAttributeBatchUpdateScope.Acquire(Me)
-        If effectiveAction = ConfigurationAction.Add Then
+        If effectiveAction = ConfigurationAction.Assign Then
           ' Minimum and Maximum are converted to Double for the range attribute.
           batchUpdateScope.BatchUpdater.QueuePropertyAttributeAddition(Me.Default, New RangeAttribute(CDbl(Me.Minimum.Value), CDbl(Me.Maximum.Value), True))
         Else
@@ -333,7 +333,7 @@ Namespace Configuration.IP2
       End Get
     End Property
 
-    Public Function GetHardwareId() As String Implements IGfxConfigurableIOObject.GetHardwareId
+    Public Function GetHardwareId() As String
       ' Index is zero-based and the id wraps at 100, for example index 0 gives "1", index 98 gives
       ' "99", index 99 gives "0" and index 100 gives "1" again.
       Return CStr((Me.Index + 1) Mod 100)
