@@ -1001,10 +1001,11 @@ Namespace Infragistics.Win.UltraWinToolbars
                 Next
             End Set
         End Property
-        Public ReadOnly Property Tabs As IEnumerable(Of RibbonTab)
+        Public ReadOnly Property Tabs As ContextualTabGroupTabCollection
             Get
-                If m_Ribbon Is Nothing Then Return New RibbonTab() {}
-                Return m_Ribbon.Tabs.Where(Function(x) x.ContextualTabGroup Is Me).ToList()
+                Dim result As New ContextualTabGroupTabCollection()
+                If m_Ribbon IsNot Nothing Then result.AddRange(m_Ribbon.Tabs.Where(Function(x) x.ContextualTabGroup Is Me))
+                Return result
             End Get
         End Property
         Public Property CaptionAppearance As AppearanceBase = New Appearance()
@@ -1014,6 +1015,14 @@ Namespace Infragistics.Win.UltraWinToolbars
             End Get
         End Property
         Public Property TabSettings As New ToolbarSettings()
+    End Class
+
+    ''' <summary>The tabs of a contextual tab group; removing one unlinks it from the group.</summary>
+    Public Class ContextualTabGroupTabCollection
+        Inherits KeyedSubObjectsCollectionBase(Of RibbonTab)
+        Protected Overrides Sub OnItemRemoved(item As RibbonTab)
+            item.ContextualTabGroup = Nothing
+        End Sub
     End Class
 
     Public Class ContextualTabGroupCollection
