@@ -136,10 +136,12 @@ Public MustInherit Class StandardBacnetObject
     ''' ReadOnlyProperty(True) marks a property read-only on the protocol side only (it is never
     ''' written to the device); code still sets it locally, so no validator stops the setters.
     ''' </summary>
-    Public Overrides ReadOnly Property PropertyValidatorsEnabled As Boolean
+    Public Overrides Property PropertyValidatorsEnabled As Boolean
         Get
             Return False
         End Get
+        Set(value As Boolean)
+        End Set
     End Property
 
     ''' <summary>

@@ -169,10 +169,13 @@ Namespace Properties
         ''' by derived classes to enable or disable the execution of the validators during
         ''' different phases of the component's life cycle.
         ''' </summary>
-        Public Overridable ReadOnly Property PropertyValidatorsEnabled As Boolean Implements IPropertyValidationHandler.PropertyValidatorsEnabled
+        Public Overridable Property PropertyValidatorsEnabled As Boolean Implements IPropertyValidationHandler.PropertyValidatorsEnabled
             Get
                 Return Me.m_PropertyValidatorsEnabled
             End Get
+            Set(value As Boolean)
+                Me.m_PropertyValidatorsEnabled = value
+            End Set
         End Property
 
         <NonSerialized()> _
