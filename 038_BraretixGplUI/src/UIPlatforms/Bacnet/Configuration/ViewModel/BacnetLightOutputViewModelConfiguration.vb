@@ -56,7 +56,7 @@ Public Class BacnetLightOutputViewModelConfiguration
       ' Applies only to triggerable linear outputs, and only when the editor is numeric. Other
       ' editor types are left unchanged rather than failing the cast.
       If e.Property Is Me.Resource.DefaultAction Then
-         If Resource.ObjectType = ObjectType.Triggerable_Linear_Output Then
+         If Resource.ObjectType = ObjectType.LightingOutput Then
             If TypeOf e.Editor Is NumericPropertyEditor Then
                DirectCast(e.Editor, NumericPropertyEditor).UnitsDisplayMode = UnitsDisplayMode.ShortName
             End If
