@@ -9,5 +9,10 @@ Public Enum ResourceEventContext
     ResourceIndex = 2
     ConfigFileLoading = 3
 
+    Creation = 4
+    Cut = 5
+    Paste = 6
+    Reset = 7
+    Restore = 8
 End Enum
 End Namespace
