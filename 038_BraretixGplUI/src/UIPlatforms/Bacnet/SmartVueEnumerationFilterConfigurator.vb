@@ -72,7 +72,7 @@ Public Class SmartVueEnumerationFilterConfigurator
         Me.UpdateFilterType(Me.m_Scene.IsStaticEnumerationFilter.Value)
         Me.LoadValidityBitFieldRegisters(Me.epeFilterRegisters)
 
-        If (Me.m_Scene.SceneFunction.Value = SmartVueSceneFunction.Enumeration OrElse Me.m_Scene.SceneFunction.Value = SmartVueSceneFunction.IntegerEnumeration) Then
+        If (Me.m_Scene.SceneFunction.Value = SmartVueSceneFunction.SelectStringEnumeration OrElse Me.m_Scene.SceneFunction.Value = SmartVueSceneFunction.SelectValueEnumeration) Then
 
             ' When ValueSelect is -1, the member list stays empty.
             If Not Me.m_Scene.SceneValue.Value.ValueSelect = -1 Then
@@ -86,7 +86,7 @@ Public Class SmartVueEnumerationFilterConfigurator
                 End If
             End If
 
-        ElseIf (Me.m_Scene.SceneFunction.Value >= SmartVueSceneFunction.FanSpeed AndAlso Me.m_Scene.SceneFunction.Value <= SmartVueSceneFunction.UserDefined5) Then
+        ElseIf (Me.m_Scene.SceneFunction.Value >= SmartVueSceneFunction.SelectFanSpeedIconGroup AndAlso Me.m_Scene.SceneFunction.Value <= SmartVueSceneFunction.SelectClockIconGroup) Then
             If Not Me.m_Scene.SceneValue.Value.ValueSelect = -1 Then
                 Dim register = DirectCast(Me.m_Scene.SceneValue.Value, SmartVueEnumRegister)
                 If (register.IsIconRegister) Then

@@ -58,8 +58,8 @@ Public Class SmartVueEnumerationFilterConfigurator
 		UpdateFilterType(Me.m_Scene.IsStaticEnumerationFilter.Value)
 		LoadValidityBitFieldRegisters(Me.epeFilterRegisters)
 
-		If m_Scene.SceneFunction.Value = SmartVueSceneFunction.SetImageFromSceneValueEnumeration _
-		   OrElse m_Scene.SceneFunction.Value = SmartVueSceneFunction.WriteSceneValueEnumeration Then
+		If m_Scene.SceneFunction.Value = SmartVueSceneFunction.SelectStringEnumeration _
+		   OrElse m_Scene.SceneFunction.Value = SmartVueSceneFunction.SelectValueEnumeration Then
 
 			' When ValueSelect is -1, the member list stays empty.
 			If m_Scene.SceneValue.Value.ValueSelect <> -1 Then
@@ -70,7 +70,7 @@ Public Class SmartVueEnumerationFilterConfigurator
 					Next
 				End If
 			End If
-		ElseIf (m_Scene.SceneFunction.Value >= SmartVueSceneFunction.WriteSceneValueIcon) AndAlso (m_Scene.SceneFunction.Value <= SmartVueSceneFunction.SetImageFromSceneValueIconMono) Then
+		ElseIf (m_Scene.SceneFunction.Value >= SmartVueSceneFunction.SelectUnitIconGroup) AndAlso (m_Scene.SceneFunction.Value <= SmartVueSceneFunction.SelectClockIconGroup) Then
 			If m_Scene.SceneValue.Value.ValueSelect <> -1 Then
 				Dim sIconRegister As SmartVueEnumRegister = m_Scene.SceneValue.Value
 				If sIconRegister.IsIconRegister Then
