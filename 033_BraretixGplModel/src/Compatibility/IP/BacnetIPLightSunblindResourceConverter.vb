@@ -448,21 +448,21 @@ Namespace Compatibility.IP
                 ' fills the translation object resource.
                 If fromResource.OutputObjectType.Value = BacnetIPSunblindOutputObjectType.Rotation Then
                     LogManager.GetLogger("PlatformTraceSource").Info("Copying resource '{0}' into resource '{1}'.", fromResource.GetDefaultNameToDisplay(), toSunblind.GetRotationObjectResource().GetDefaultNameToDisplay())
-                    toSunblind.GetRotationObjectResource().ObjectName.Value = DirectCast(fromResource, BacnetIPSunblindRotationOutputObjectResource).ObjectName.Value
-                    toSunblind.GetRotationObjectResource().CovMinSendTime.Value = DirectCast(fromResource, BacnetIPSunblindRotationOutputObjectResource).CovMinSendTime.Value
-                    toSunblind.GetRotationObjectResource().CovPeriod.Value = DirectCast(fromResource, BacnetIPSunblindRotationOutputObjectResource).CovPeriod.Value
-                    toSunblind.GetRotationObjectResource().CovIncrement.Value = DirectCast(fromResource, BacnetIPSunblindRotationOutputObjectResource).CovIncrement.Value
-                    toSunblind.GetRotationObjectResource().ObjectUnit.Value = DirectCast(fromResource, BacnetIPSunblindRotationOutputObjectResource).ObjectUnit.Value
+                    toSunblind.GetRotationObjectResource().ObjectName.Value = fromResource.ObjectName.Value
+                    toSunblind.GetRotationObjectResource().CovMinSendTime.Value = fromResource.CovMinSendTime.Value
+                    toSunblind.GetRotationObjectResource().CovPeriod.Value = fromResource.CovPeriod.Value
+                    toSunblind.GetRotationObjectResource().CovIncrement.Value = fromResource.CovIncrement.Value
+                    toSunblind.GetRotationObjectResource().ObjectUnit.Value = fromResource.ObjectUnit.Value
                     ' The child object is saved inside the try. A failure before this line leaves
                     ' the child unsaved, but the sunblind below is still saved.
                     toSunblind.GetRotationObjectResource().Save()
                 Else
                     LogManager.GetLogger("PlatformTraceSource").Info("Copying resource '{0}' into resource '{1}'.", fromResource.GetDefaultNameToDisplay(), toSunblind.GetTranslationObjectResource().GetDefaultNameToDisplay())
-                    toSunblind.GetTranslationObjectResource().ObjectName.Value = DirectCast(fromResource, BacnetIPSunblindTranslationOutputObjectResource).ObjectName.Value
-                    toSunblind.GetTranslationObjectResource().CovMinSendTime.Value = DirectCast(fromResource, BacnetIPSunblindTranslationOutputObjectResource).CovMinSendTime.Value
-                    toSunblind.GetTranslationObjectResource().CovPeriod.Value = DirectCast(fromResource, BacnetIPSunblindTranslationOutputObjectResource).CovPeriod.Value
-                    toSunblind.GetTranslationObjectResource().CovIncrement.Value = DirectCast(fromResource, BacnetIPSunblindTranslationOutputObjectResource).CovIncrement.Value
-                    toSunblind.GetTranslationObjectResource().ObjectUnit.Value = DirectCast(fromResource, BacnetIPSunblindTranslationOutputObjectResource).ObjectUnit.Value
+                    toSunblind.GetTranslationObjectResource().ObjectName.Value = fromResource.ObjectName.Value
+                    toSunblind.GetTranslationObjectResource().CovMinSendTime.Value = fromResource.CovMinSendTime.Value
+                    toSunblind.GetTranslationObjectResource().CovPeriod.Value = fromResource.CovPeriod.Value
+                    toSunblind.GetTranslationObjectResource().CovIncrement.Value = fromResource.CovIncrement.Value
+                    toSunblind.GetTranslationObjectResource().ObjectUnit.Value = fromResource.ObjectUnit.Value
                     toSunblind.GetTranslationObjectResource().Save()
                 End If
             Catch ex As Exception
