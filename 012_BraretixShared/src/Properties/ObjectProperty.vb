@@ -5,7 +5,7 @@ Imports System.Text
 Imports System.Xml
 
 Namespace Properties
-  <ObjectRead.Xml.ObjectXmlReader(GetType(ObjectPropertyXmlReader)), ObjectWrite.Xml.ObjectXmlWriter(GetType(ObjectPropertyXmlWriter))>
+  <ObjectRead.Xml.ObjectXmlReader(GetType(ObjectPropertyXmlReader)), ObjectWrite.Xml.ObjectXmlWriter(GetType(ObjectPropertyXmlWriter)), ObjectRead.Json.ObjectJsonReader(GetType(ObjectPropertyJsonReader)), ObjectWrite.Json.ObjectJsonWriter(GetType(ObjectPropertyJsonWriter))>
   Public MustInherit Class ObjectProperty
     Inherits ObjectMember
     Implements IObjectPropertyContainer, Braretix.Shared.ObjectRead.IReadableObject, Braretix.Shared.ObjectWrite.IWritableObject
