@@ -65,10 +65,13 @@ Public MustInherit Class DisplayableObjectTreeManager
     End Get
   End Property
 
-  Public Overridable ReadOnly Property Image() As System.Drawing.Image Implements IDisplayableObject.Image
+  Public Overridable Property Image() As System.Drawing.Image Implements IDisplayableObject.Image
     Get
-      Return Nothing
+      Return m_Image
     End Get
+    Set(ByVal value As System.Drawing.Image)
+      m_Image = value
+    End Set
   End Property
 
 #Region " Selection "
@@ -332,6 +335,74 @@ Public MustInherit Class DisplayableObjectTreeManager
   End Sub
 #End Region
 
+#Region " Multiple objects batch updates "
+  ''' <summary>
+  ''' A multiple selection object (the sender) starts or finishes copying one change to every
+  ''' selected object.
+  ''' </summary>
+  Public Sub NotifyMultipleObjectsBatchUpdateStarted(ByVal sender As Object, ByVal e As EventArgs)
+    OnMultipleObjectsBatchUpdateStarted(sender, e)
+  End Sub
+
+  Public Sub NotifyMultipleObjectsBatchUpdateFinished(ByVal sender As Object, ByVal e As EventArgs)
+    OnMultipleObjectsBatchUpdateFinished(sender, e)
+  End Sub
+
+  Protected Overridable Sub OnMultipleObjectsBatchUpdateStarted(ByVal sender As Object, ByVal e As EventArgs)
+  End Sub
+
+  Protected Overridable Sub OnMultipleObjectsBatchUpdateFinished(ByVal sender As Object, ByVal e As EventArgs)
+  End Sub
+#End Region
+
+#Region " Selection refresh and services "
+  ''' <summary>
+  ''' Shows the selected objects again: an empty batch update makes the displayer redisplay them
+  ''' when it finishes. Inside a batch update the batch's own end does it.
+  ''' </summary>
+  Public Sub RefreshSelection()
+    If InBatchUpdate Then Return
+    NotifyBatchUpdateStarted(EventArgs.Empty)
+    NotifyBatchUpdateFinished(EventArgs.Empty)
+  End Sub
+
+  ''' <summary>
+  ''' Registers an object offering services (menus, tool tips, mouse events) to the tree's objects.
+  ''' </summary>
+  Public Sub AddService(ByVal service As Object)
+    If Not m_Services.Contains(service) Then
+      m_Services.Add(service)
+    End If
+  End Sub
+#End Region
+
+#Region " Multiple selection replication "
+  ''' <summary>
+  ''' The object the displayer made for the last multiple selection.
+  ''' </summary>
+  Public Property CurrentMultipleSelection As MultipleDisplayableObject
+
+  ''' <summary>
+  ''' Stops and restarts copying a change of one selected object to the others, while the
+  ''' manager itself changes several of them.
+  ''' </summary>
+  Public Sub SuspendMultipleSelectionReplicatePropertyChange()
+    If CurrentMultipleSelection IsNot Nothing Then CurrentMultipleSelection.SuspendReplicatePropertyChange()
+  End Sub
+
+  Public Sub ResumeMultipleSelectionReplicatePropertyChange()
+    If CurrentMultipleSelection IsNot Nothing Then CurrentMultipleSelection.ResumeReplicatePropertyChange()
+  End Sub
+#End Region
+
+#Region " Unused objects "
+  ''' <summary>
+  ''' Edits the objects under obj that nothing uses; the base manager has none to edit.
+  ''' </summary>
+  Public Overridable Sub OnEditUnusedObjects(ByVal obj As Object)
+  End Sub
+#End Region
+
 #End Region
 
 #Region " Object tree changes management "
@@ -506,6 +577,8 @@ Public MustInherit Class DisplayableObjectTreeManager
 
   Private m_PersistentStateStore As New ObjectStateStore
   Private m_Visible As Boolean = True
+  Private m_Image As System.Drawing.Image
+  Private m_Services As New List(Of Object)
 
 #End Region
 

@@ -11,6 +11,12 @@ Namespace Configuration.Common
         ImageOnly
         <Description("Show text only")>
         TextOnly
+        <Description("Classic")>
+        Classic = 3
+        <Description("Text left, image right")>
+        TextLeftImageRight = 4
+        <Description("Custom")>
+        Custom = 5
         ''' <summary> The IP2 controller shows Values as Description (IP2LcdConverter). </summary>
         <Description("Show values")>
         Values

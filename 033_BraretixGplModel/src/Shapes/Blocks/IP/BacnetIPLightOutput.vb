@@ -398,7 +398,7 @@ Namespace Shapes.Blocks.IP
         ' Both Dali ports follow this flag. They are usable only when the output type is Dali and
         ' return to program-only for any other type.
         Dim isDali As Boolean = lightOutput.OutputType.Value =
-          Configuration.Common.LightAndSunblindOutputType.Dali
+          Configuration.Common.LightAndSunblindOutputType.LightDALI
 
         DaliFaultOutput.SetProgramOnly(Not isDali)
 
@@ -408,7 +408,7 @@ Namespace Shapes.Blocks.IP
         ' None. For example, a Dali output with mode None, or any non-Dali output, leaves it
         ' program-only even though CreatePorts makes it visible.
         ColorInput.SetProgramOnly(Not isDali OrElse
-                                  lightOutput.ColorManagement.Value = ColorManagementMode.None)
+                                  lightOutput.ColorManagement.Value = Configuration.Common.LightColorManagement.NoColor)
       End If
     End Sub
 

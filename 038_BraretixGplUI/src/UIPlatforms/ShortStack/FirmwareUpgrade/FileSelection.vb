@@ -100,7 +100,7 @@ Public Class FileSelection
 
         Try
             If Not ValidateFileSelection(Me.txtFirmwareBinaryFile) Then
-                m_Wizard.BlockControlButtons(ControlButtons.NextButton)
+                m_Wizard.BlockControlButtons(ControlButtons.[Next])
                 Return False
             End If
 
@@ -123,13 +123,13 @@ Public Class FileSelection
             Me.txtFirmwareBinaryFile.Text = m_Wizard.GetData(Of UpgradeFirmwareWizardData).FirmwareFile.FileInfo.FullName
 
             If Not ValidateFileSelection(Me.txtFirmwareBinaryFile) Then
-                m_Wizard.BlockControlButtons(ControlButtons.NextButton)
+                m_Wizard.BlockControlButtons(ControlButtons.[Next])
             Else
                 m_Wizard.BlockControlButtons(ControlButtons.None)
             End If
         Else
             ' If doesn't come from the history, block 'next' button
-            m_Wizard.BlockControlButtons(ControlButtons.NextButton)
+            m_Wizard.BlockControlButtons(ControlButtons.[Next])
 
             Me.lblModelStatus.Text = String.Empty
             Me.lblCrcStatus.Text = String.Empty
@@ -162,7 +162,7 @@ Public Class FileSelection
             Me.txtFirmwareBinaryFile.Focus()
 
             If Not ValidateFileSelection(Me.txtFirmwareBinaryFile) Then
-                m_Wizard.BlockControlButtons(ControlButtons.NextButton)
+                m_Wizard.BlockControlButtons(ControlButtons.[Next])
             Else
                 m_Wizard.BlockControlButtons(ControlButtons.None)
             End If
@@ -181,7 +181,7 @@ Public Class FileSelection
         Try
             m_FirmwareFile = New FirmwareFile(textBox.Text)
             m_Wizard.GetData(Of UpgradeFirmwareWizardData).FirmwareFile = m_FirmwareFile
-            If m_FirmwareFile.FileStatus = FirmwareStatus.Ok Then
+            If m_FirmwareFile.FileStatus = FirmwareStatus.ValidFirmware Then
                 Me.txtModelType.Text = m_FirmwareFile.ModelTemplate.ModelName
                 Me.txtFirmwareVersion.Text = m_FirmwareFile.Version.ToString()
                 Me.txtFirmwareSize.Text = String.Format("{0} bytes", m_FirmwareFile.FirmwareSize).ToString()
@@ -195,7 +195,7 @@ Public Class FileSelection
 
                 ' Select Case True runs the first case whose condition is true.
                 Select Case True
-                    Case m_FirmwareFile.ModelTemplate.Type = DeviceTemplateType.Generic
+                    Case m_FirmwareFile.ModelTemplate.Type = DeviceTemplateType.Device
                         ' Generic template: a case-insensitive match on the file's own model type
                         ' comes first, then the file's list of compatible model types.
                         If String.Compare(m_FirmwareFile.ModelType, deviceModelType, True) = 0 Then
@@ -220,7 +220,7 @@ Public Class FileSelection
                             End If
                         End If
 
-                    Case m_FirmwareFile.ModelTemplate.Type = DeviceTemplateType.Specific
+                    Case m_FirmwareFile.ModelTemplate.Type = DeviceTemplateType.Extension
                         ' Specific template: the file decides whether this device model is
                         ' supported.
                         If m_FirmwareFile.IsSupportedForDownload(deviceModelType) Then
