@@ -1435,7 +1435,7 @@ Namespace Configuration.IP2
             enumMemberRepresentationMapper.AddToMap(PropertyIdentifier.LogBuffer, "log-buffer")
             ' The mapped name differs from the enum member name and is used as written.
             enumMemberRepresentationMapper.AddToMap(PropertyIdentifier.LogDeviceObjectProperty, "source-reference")
-            enumMemberRepresentationMapper.AddToMap(PropertyIdentifier.Enable, "enable")
+            enumMemberRepresentationMapper.AddToMap(PropertyIdentifier.LogEnable, "enable")
             ' The mapped name differs from the enum member name and is used as written.
             enumMemberRepresentationMapper.AddToMap(PropertyIdentifier.LogInterval, "logging-interval")
             enumMemberRepresentationMapper.AddToMap(PropertyIdentifier.MaximumValue, "maximum-value")
@@ -1497,13 +1497,13 @@ Namespace Configuration.IP2
             enumMemberRepresentationMapper.AddToMap(PropertyIdentifier.ValueChangeTime, "value-change-time")
             enumMemberRepresentationMapper.AddToMap(PropertyIdentifier.EventDetectionEnable, "event-detection-enable")
             enumMemberRepresentationMapper.AddToMap(PropertyIdentifier.CovMinSendTime, "cov-min-send-time")
-            enumMemberRepresentationMapper.AddToMap(PropertyIdentifier.TimeToNextState, "time-to-next-state")
-            enumMemberRepresentationMapper.AddToMap(PropertyIdentifier.NextState, "next-state")
-            enumMemberRepresentationMapper.AddToMap(PropertyIdentifier.SaturationTime, "saturation-time")
-            enumMemberRepresentationMapper.AddToMap(PropertyIdentifier.CovMaxSendTime, "cov-max-send-time")
-            enumMemberRepresentationMapper.AddToMap(PropertyIdentifier.RampTime, "ramp-time")
-            enumMemberRepresentationMapper.AddToMap(PropertyIdentifier.SaturationLowLimitEnable, "saturation-low-limit-enable")
-            enumMemberRepresentationMapper.AddToMap(PropertyIdentifier.SaturationHighLimitEnable, "saturation-high-limit-enable")
+            enumMemberRepresentationMapper.AddToMap(PropertyIdentifier.ScheduleTimeToNextState, "time-to-next-state")
+            enumMemberRepresentationMapper.AddToMap(PropertyIdentifier.ScheduleNextState, "next-state")
+            enumMemberRepresentationMapper.AddToMap(PropertyIdentifier.PidSaturationTime, "saturation-time")
+            enumMemberRepresentationMapper.AddToMap(PropertyIdentifier.CustomCovPeriod, "cov-max-send-time")
+            enumMemberRepresentationMapper.AddToMap(PropertyIdentifier.PidRampTime, "ramp-time")
+            enumMemberRepresentationMapper.AddToMap(PropertyIdentifier.PidSaturationTimeLowLimitEnable, "saturation-low-limit-enable")
+            enumMemberRepresentationMapper.AddToMap(PropertyIdentifier.PidSaturationTimeHighLimitEnable, "saturation-high-limit-enable")
             enumMemberRepresentationMapper.AddToMap(PropertyIdentifier.LoopDeadband, "loop-deadband")
         End Sub
 

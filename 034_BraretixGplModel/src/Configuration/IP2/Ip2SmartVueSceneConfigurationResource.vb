@@ -334,9 +334,9 @@ Namespace Configuration.IP2
                     ' The register index is one-based: the register at list position 0 gets index
                     ' 1.
                     Return DirectCast(SceneManager, SmartVueSceneManager).DefaultRegisters.IndexOf(register) + 1
-                Case SmartVueRegisterSection.LocalRegisters
+                Case SmartVueRegisterSection.StandardRegisters
                     Return DirectCast(SceneManager, SmartVueSceneManager).StandardRegisters.IndexOf(register) + 1
-                Case SmartVueRegisterSection.GlobalRegisters
+                Case SmartVueRegisterSection.SharedRegisters
                     Return DirectCast(SceneManager, SmartVueSceneManager).SharedRegisters.IndexOf(register) + 1
                 Case SmartVueRegisterSection.ConstantRegisters
                     Return DirectCast(SceneManager, SmartVueSceneManager).ConstantRegisters.IndexOf(register) + 1
