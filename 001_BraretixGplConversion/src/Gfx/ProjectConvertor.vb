@@ -106,7 +106,7 @@ Namespace Gfx
                     project.MeasurementSystem = target
                 Catch ex As Exception
                     ' The source system in this message is taken to be the opposite of the target.
-                    Loggers.Logger.Info(String.Format("An error occured while changing the measurement system from {0} to {1} the project '{2}' (type '{3}').", If(target = Network.Data.MeasurementSystem.Imperial, Network.Data.MeasurementSystem.Metric, Network.Data.MeasurementSystem.Imperial), target, project.Name, TypeName(project)), ex)
+                    Loggers.Logger.Info(String.Format("An error occured while changing the measurement system from {0} to {1} the project '{2}' (type '{3}').", If(target = Network.Data.MeasurementSystem.US, Network.Data.MeasurementSystem.Metric, Network.Data.MeasurementSystem.US), target, project.Name, TypeName(project)), ex)
                 End Try
                 Loggers.Logger.Info("The project '{0}' is successfully converted to the target measurement system '{1}'.", project.Name, target.ToString())
             Catch ex As Exception

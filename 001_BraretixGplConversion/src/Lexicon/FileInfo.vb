@@ -227,7 +227,7 @@ Namespace Lexicon
 
         Public Overrides Sub Save()
             ' OutputFileName needs a directory part. Missing folders are created before writing.
-            Dim outputDirectory As String = Path.GetDirectoryName(OutputFileName)
+            Dim outputDirectory As String = IO.Path.GetDirectoryName(OutputFileName)
 
             If Not Directory.Exists(outputDirectory) Then
                 Directory.CreateDirectory(outputDirectory)
@@ -273,7 +273,7 @@ Namespace Lexicon
         End Sub
 
         Public Overrides Sub Save()
-            Dim outputDirectory As String = Path.GetDirectoryName(OutputFileName)
+            Dim outputDirectory As String = IO.Path.GetDirectoryName(OutputFileName)
 
             If Not Directory.Exists(outputDirectory) Then
                 Directory.CreateDirectory(outputDirectory)

@@ -19,11 +19,11 @@ Namespace Lexicon
         ''' </summary>
         Public Overrides Property OutputFileName As String
             Get
-                Return Path.Combine(OutputBaseDirectory, String.Format(String.Format("{0}.{1}", OutputFileDisplayName, Extension)))
+                Return IO.Path.Combine(OutputBaseDirectory, String.Format(String.Format("{0}.{1}", OutputFileDisplayName, Extension)))
             End Get
             Set(value As String)
-                OutputBaseDirectory = Path.GetDirectoryName(value)
-                OutputFileDisplayName = Path.GetFileNameWithoutExtension(value)
+                OutputBaseDirectory = IO.Path.GetDirectoryName(value)
+                OutputFileDisplayName = IO.Path.GetFileNameWithoutExtension(value)
             End Set
         End Property
 
@@ -40,8 +40,8 @@ Namespace Lexicon
         ''' </summary>
         Public Sub New(inputFileName As String, outputFileName As String)
             MyBase.New(inputFileName)
-            Me.OutputBaseDirectory = Path.GetDirectoryName(outputFileName)
-            Me.OutputFileDisplayName = Path.GetFileNameWithoutExtension(outputFileName)
+            Me.OutputBaseDirectory = IO.Path.GetDirectoryName(outputFileName)
+            Me.OutputFileDisplayName = IO.Path.GetFileNameWithoutExtension(outputFileName)
         End Sub
 
         Public Sub New(inputFileName As String)

@@ -84,7 +84,7 @@ Namespace Lexicon
         End Sub
 
         Public Sub UpdateInfo(textFormat As String, arguments As String(), numberIndex As Int32,
-                              status As LexiconConversionStatus)
+                              Optional status As LexiconConversionStatus = LexiconConversionStatus.None)
             ' The key is the fully formatted text, using the arguments as given. Calls with the
             ' same format and arguments therefore merge into one entry, and the first status
             ' passed is the one kept.

@@ -1666,7 +1666,7 @@ Namespace Lexicon
                                                 {v.FullName.Value, CustomLexiconFormat, "---> ", If(v.Value.Value Is Nothing, String.Empty, v.Value.Value.ToString)}, 1)
                             taskInfo.StringValueFound += 1
 
-                        Case Model.Configuration.Variables.SimpleVariableType.Enumeration
+                        Case Model.Configuration.Variables.SimpleVariableType.[Enum]
 
                             taskInfo.EnumFound += 1
                             Dim index As Integer = 1
@@ -1729,7 +1729,7 @@ Namespace Lexicon
                             End If
                             taskInfo.StringValueFound += 1
 
-                        Case Model.Configuration.Variables.SimpleVariableType.Enumeration
+                        Case Model.Configuration.Variables.SimpleVariableType.[Enum]
                             taskInfo.EnumFound += 1
                             Dim index As Integer = 1
                             For Each m In v.EnumMembers.Value
@@ -1796,7 +1796,7 @@ Namespace Lexicon
             Try
                 taskInfo = New LexiconConversionTaskGroupInfo(gfx.Description, "Total custom lexicons translated:  {1} on {0}.", LexiconConversionStatus.None, LexiconConversionStatus.Warning)
                 gfx.OpenOnTextMode()
-                For Each xml In gfx.Xmls
+                For Each xml As FileInfo In gfx.Xmls
                     Dim value1 = String.Empty
                     If Me.TryTranslateManualInputs(xml.Value, project.LexiconFileInfo.Lexicon, taskInfo, value1) Then
                         xml.Value = value1
@@ -1825,7 +1825,7 @@ Namespace Lexicon
             Try
                 taskInfo = New LexiconConversionTaskGroupInfo(gfx.Description, "Total custom lexicons created: {1} on {0}.", LexiconConversionStatus.None, LexiconConversionStatus.Warning)
                 gfx.OpenOnTextMode()
-                For Each xml In gfx.Xmls
+                For Each xml As FileInfo In gfx.Xmls
                     LexiconizeManualInputs(xml.Value, project.LexiconFileInfo.Lexicon, taskInfo)
                 Next
                 Result.Add(taskInfo)

@@ -111,9 +111,9 @@ Namespace Lexicon
                         ' decoded as UTF-8 text, and all other entries are kept as raw streams.
                         Select Case FileInfo.GetExtension(zipEntry.Name).ToLower
                             Case "dg5"
-                                result.DG5Files.Add(New ProjectDG5FileInfo(zipEntry.Name, Encoding.UTF8.GetString(FileInfo.ReadStream(zipEntry.Stream))))
+                                result.DG5Files.Add(New ProjectDG5FileInfo(zipEntry.Name, System.Text.Encoding.UTF8.GetString(FileInfo.ReadStream(zipEntry.Stream))))
                             Case "json"
-                                result.JSonFiles.Add(New ProjectJSonFileInfo(New ProjectJSonFileInfo(zipEntry.Name, Encoding.UTF8.GetString(FileInfo.ReadStream(zipEntry.Stream)))))
+                                result.JSonFiles.Add(New ProjectJSonFileInfo(New ProjectJSonFileInfo(zipEntry.Name, System.Text.Encoding.UTF8.GetString(FileInfo.ReadStream(zipEntry.Stream)))))
                             Case Else
                                 ' A copy is needed because the decompressed streams are disposed
                                 ' in Finally. The copy is what Save later writes and disposes.

@@ -123,10 +123,10 @@ Namespace Gfx.Rules
             ' Only the four temperature interpretations qualify, and the unit is looked up only
             ' for them. A unit that is already in the target system also yields Nothing.
             Select Case resource.SignalInterpretation.Value
-                Case Configuration.IP.BacnetIPInputSignalInterpretation.ResistanceNTC20000, _
-                  Configuration.IP.BacnetIPInputSignalInterpretation.ResistanceNTC35531, _
-                  Configuration.IP.BacnetIPInputSignalInterpretation.VoltageTemperature_10Kb3435, _
-                  Configuration.IP.BacnetIPInputSignalInterpretation.VoltageTemperature_10Kb3892
+                Case Configuration.IP.BacnetIPInputSignalInterpretation.Thermistor, _
+                  Configuration.IP.BacnetIPInputSignalInterpretation.Thermistor, _
+                  Configuration.IP.BacnetIPInputSignalInterpretation.Thermistor, _
+                  Configuration.IP.BacnetIPInputSignalInterpretation.Thermistor
                     Dim measurementUnit As Unit = Units.GetUnit(resource.ObjectUnit.Value)
                     If Units.MeasurementSystemNeedChange(context, measurementUnit) Then
                         Return measurementUnit
@@ -142,10 +142,10 @@ Namespace Gfx.Rules
             Dim measurementUnit As Unit = Units.GetUnit(resource.ObjectUnit.Value)
             If Units.MeasurementSystemNeedChange(context, measurementUnit) Then
                 Select Case resource.SignalInterpretation.Value
-                    Case Configuration.Bacnet.InputSignalInterpretation.ResistanceNTC20000, _
-                      Configuration.Bacnet.InputSignalInterpretation.ResistanceNTC35531, _
-                      Configuration.Bacnet.InputSignalInterpretation.VoltageTemperature_10Kb3435, _
-                      Configuration.Bacnet.InputSignalInterpretation.VoltageTemperature_10Kb3892
+                    Case Configuration.Bacnet.InputSignalInterpretation.Thermistor, _
+                      Configuration.Bacnet.InputSignalInterpretation.Thermistor, _
+                      Configuration.Bacnet.InputSignalInterpretation.Thermistor, _
+                      Configuration.Bacnet.InputSignalInterpretation.Thermistor
                         Return measurementUnit
                 End Select
             End If
@@ -157,10 +157,10 @@ Namespace Gfx.Rules
             ' ShortStack inputs carry their format directly, so no unit lookup is made.
             If Units.MeasurementSystemNeedChange(context, resource.Format) Then
                 Select Case resource.SignalInterpretation.Value
-                    Case Configuration.ShortStack.InputSignalInterpretation.ResistanceNTC20000, _
-                      Configuration.ShortStack.InputSignalInterpretation.ResistanceNTC35531, _
-                      Configuration.ShortStack.InputSignalInterpretation.VoltageTemperature_10Kb3435, _
-                      Configuration.ShortStack.InputSignalInterpretation.VoltageTemperature_10Kb3892
+                    Case Configuration.ShortStack.InputSignalInterpretation.Thermistor, _
+                      Configuration.ShortStack.InputSignalInterpretation.Thermistor, _
+                      Configuration.ShortStack.InputSignalInterpretation.Thermistor, _
+                      Configuration.ShortStack.InputSignalInterpretation.Thermistor
                         Return resource.Format
                 End Select
             End If
