@@ -254,7 +254,7 @@ Namespace Documents
 #Region "Properties"
 
         '''<summary>Variable for property <see cref="Name" />.</summary>
-        <XmlElementName("Name")> _
+        <Global.Braretix.Shared.Serialization.XmlElementName("Name")> _
         Private m_Name As String
 
         ''' <summary>
@@ -288,7 +288,7 @@ Namespace Documents
         Private m_RedoStack As Stack(Of Command)
 
         ''' <summary>Variable for property <see cref="Project" />.</summary>
-        <XmlElementName("Prj")> _
+        <Global.Braretix.Shared.Serialization.XmlElementName("Prj")> _
         Private m_Project As Project
 
         ''' <summary>
@@ -824,9 +824,9 @@ Namespace Documents
 
         Private Function GetBindingStrings(ByVal layoutVariable As Variable) As IEnumerable(Of String)
             Dim bindingStrings As List(Of String) = New List(Of String)()
-            Dim outgoingBindings As IEnumerable(Of IBinding) = layoutVariable.OutgoingBindings
+            Dim outgoingBindings As IEnumerable(Of IBinding) = layoutVariable.Bindings
             Dim formatter As BindingStringFormatter = New BindingStringFormatter()
-            formatter.SourceQueryBuildingOptions = New QueryBuildingOptions() With {.RepresentationMode = QueryRepresentation.Compact}
+            formatter.SourceQueryBuildingOptions = New QueryBuildingOptions() With {.RepresentationMode = QueryRepresentation.Simplified}
             formatter.TargetQueryBuildingOptions = New QueryBuildingOptions() With {.RepresentationMode = QueryRepresentation.Path}
 
             ' Only bindings that implement IStringFormattable are exported; any others are dropped
@@ -843,7 +843,7 @@ Namespace Documents
 
             ' The sequence must be a List(Of String) at runtime, because DirectCast throws
             ' InvalidCastException for any other type.
-            Call rebuilder.RestoreBindings(DirectCast(bindingStrings, List(Of String)), New BindingCreationOptions() With {.ForceBinding = False, .UpdateDirection = BindingUpdateDirection.Target})
+            Call rebuilder.RestoreBindings(DirectCast(bindingStrings, List(Of String)), New BindingCreationOptions() With {.ForceBinding = False, .UpdateDirection = BindingUpdateDirection.TargetFromSource})
         End Sub
     End Class
 End Namespace
