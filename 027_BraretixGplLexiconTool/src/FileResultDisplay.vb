@@ -75,7 +75,7 @@ Public Class FileResultDisplay
             Return
         End If
 
-        For Each info In file.GetStatisticsInfos()
+        For Each info As LexiconConversionTaskInfo In file.GetStatisticsInfos()
 
             For Each msg In info.GetSummary()
 
