@@ -160,7 +160,7 @@ Public Class SelectLexiconFilesPage
         End If
         ' Back and Cancel are always available. Next is available only when the lexicon is valid
         ' and, in translate mode, at least one gfx or DG5 project is valid.
-        Wizard.UnblockControlButtons(ControlButtons.Backward Or ControlButtons.Cancel Or If(hasValidFiles, ControlButtons.Nextward, ControlButtons.None))
+        Wizard.UnblockControlButtons(ControlButtons.Previous Or ControlButtons.Cancel Or If(hasValidFiles, ControlButtons.Next, ControlButtons.None))
     End Sub
 
     Private Sub ResetEnability()

@@ -128,7 +128,7 @@ Public Class SelectProjectFilesPage
         ' Moving on needs both an Excel file name and at least one input file. Browse buttons stay
         ' unblocked either way.
         Dim canMove = Not String.IsNullOrEmpty(TextBoxExcelFile.Text) AndAlso Not ListViewProjectFiles.Items.Count <= 0
-        Wizard.UnblockControlButtons(ControlButtons.BrowseOnly Or If(canMove, ControlButtons.MoveToNext, ControlButtons.None))
+        Wizard.UnblockControlButtons(ControlButtons.Previous Or ControlButtons.Cancel Or If(canMove, ControlButtons.Next, ControlButtons.None))
     End Sub
 
     Private Function IsExcelFileNameAccepted() As Boolean

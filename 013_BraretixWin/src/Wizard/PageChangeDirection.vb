@@ -11,5 +11,7 @@ Public Enum PageChangeDirection
     ''' Forward change
     ''' </summary>
     Forward
+    ''' <summary> No move requested. </summary>
+    None
 End Enum
 End Namespace
