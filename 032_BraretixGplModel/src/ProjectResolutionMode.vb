@@ -16,4 +16,7 @@ Public Enum ProjectResolutionMode
 
    ''' <summary> Id of the root project, as written in the program code file path. </summary>
    Root
+
+   ''' <summary> The project is resolved from the server database. </summary>
+   Server
 End Enum

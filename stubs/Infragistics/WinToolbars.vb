@@ -159,8 +159,15 @@ Namespace Infragistics.Win.UltraWinToolbars
         End Property
     End Class
 
+    ''' <summary>The images of a tool, shared or per instance.</summary>
+    Public MustInherit Class ToolPropsBase
+        Public Property AppearancesSmall As New AppearancesHolder()
+        Public Property AppearancesLarge As New AppearancesHolder()
+    End Class
+
     ''' <summary>What all instances of one tool (all tools of one key) share.</summary>
     Public Class SharedProps
+        Inherits ToolPropsBase
         Friend ReadOnly Items As New List(Of ToolStripItem)
         Friend Owner As ToolBase
         Private m_Caption As String
@@ -213,8 +220,6 @@ Namespace Infragistics.Win.UltraWinToolbars
         Public Property Priority As Integer
         Public Property CustomizerCaption As String
         Public Property Width As Integer
-        Public Property AppearancesSmall As New AppearancesHolder()
-        Public Property AppearancesLarge As New AppearancesHolder()
 
         ''' <summary>The tools of this key in the toolbars, menus and ribbon groups.</summary>
         Public ReadOnly Property ToolInstances As ToolsCollection
@@ -229,6 +234,7 @@ Namespace Infragistics.Win.UltraWinToolbars
 
     ''' <summary>What one instance of a tool holds for itself.</summary>
     Public Class ToolInstanceProps
+        Inherits ToolPropsBase
         Public Property IsFirstInGroup As Boolean
         Public Property MinimumSizeOnRibbon As RibbonToolSize
         Public Property MaximumSizeOnRibbon As RibbonToolSize
@@ -238,8 +244,6 @@ Namespace Infragistics.Win.UltraWinToolbars
         Public Property DisplayStyle As ToolDisplayStyle
         Public Property Visible As DefaultableBoolean
         Public Property Width As Integer
-        Public Property AppearancesSmall As New AppearancesHolder()
-        Public Property AppearancesLarge As New AppearancesHolder()
     End Class
 
     Public Class ToolbarSettings
@@ -696,6 +700,12 @@ Namespace Infragistics.Win.UltraWinToolbars
                 Return Nothing
             End Get
         End Property
+
+        ''' <summary>Adds a tool and returns its index, as Infragistics' Add does.</summary>
+        Public Overloads Function Add(tool As ToolBase) As Integer
+            MyBase.Add(tool)
+            Return Count - 1
+        End Function
 
         ''' <summary>Adds an instance of the manager's tool of this key.</summary>
         Public Function AddTool(key As String) As ToolBase

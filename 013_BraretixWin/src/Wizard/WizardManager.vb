@@ -112,6 +112,43 @@ Namespace Wizard
             End Set
         End Property
 
+        <Description("The color of the title."), _
+        Category("Braretix")>
+        Public Property TitleColor() As Color
+            Get
+                Return m_TitleLabel.ForeColor
+            End Get
+            Set(ByVal value As Color)
+                m_TitleLabel.ForeColor = value
+            End Set
+        End Property
+
+        <Description("The color of the page description."), _
+        Category("Braretix")>
+        Public Property PageDescriptionColor() As Color
+            Get
+                Return m_PageDescriptionLabel.ForeColor
+            End Get
+            Set(ByVal value As Color)
+                m_PageDescriptionLabel.ForeColor = value
+            End Set
+        End Property
+
+        <Description("Whether the Back, Next and Cancel buttons are drawn flat."), _
+        Category("Braretix"), _
+        DefaultValue(False)>
+        Public Property UseFlatMode() As Boolean
+            Get
+                Return m_CancelButton.FlatStyle = FlatStyle.Flat
+            End Get
+            Set(ByVal value As Boolean)
+                Dim style As FlatStyle = If(value, FlatStyle.Flat, FlatStyle.Standard)
+                m_PreviousButton.FlatStyle = style
+                m_NextButton.FlatStyle = style
+                m_CancelButton.FlatStyle = style
+            End Set
+        End Property
+
 
         <Description("The image that will be displayed on top right corner."), _
         Category("Braretix"), _

@@ -10,5 +10,7 @@ Public Enum SynchronizationParameterOption
     RequiresSavingProject = 2 ^ 1
 
     Standard = 2 ^ 2
+    ShowInDatabase = 2 ^ 3
+    Both = 2 ^ 4
 End Enum
 End Namespace

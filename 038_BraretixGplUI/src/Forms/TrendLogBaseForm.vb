@@ -214,15 +214,15 @@ Public MustInherit Class TrendLogBaseForm
 
             ' Snapshot views hide Reload. Other views hide Pause, Clear All Series and the maximum
             ' point count item. These lookups need every key to be present on the toolbar.
-            If TrendLogManager.ViewMode = TrendLogViewMode.Snapshot Then
-                MenuGenerator.Toolbar.Tools(MenuGenerator.GetKeyValue(BackgroundOperation.LoadDataSource)).SharedProps.Visible = False
+            If TrendLogManager.ViewMode = TrendLogViewMode.LivePoints Then
+                MenuGenerator.Toolbar.Tools(MenuGenerator.GetKeyValue(BackgroundOperation.ReloadData)).SharedProps.Visible = False
             Else
-                MenuGenerator.Toolbar.Tools(MenuGenerator.GetKeyValue(BackgroundOperation.StopSync)).SharedProps.Visible = False
-                MenuGenerator.Toolbar.Tools(MenuGenerator.GetKeyValue(BackgroundOperation.ClearSeriesAll)).SharedProps.Visible = False
+                MenuGenerator.Toolbar.Tools(MenuGenerator.GetKeyValue(BackgroundOperation.Pause)).SharedProps.Visible = False
+                MenuGenerator.Toolbar.Tools(MenuGenerator.GetKeyValue(BackgroundOperation.ClearData)).SharedProps.Visible = False
 
                 ' Needs a PopupMenuTool keyed "Setting" that contains the maximum point count
                 ' tool. Overrides of CreateToolbarSettingMenu must keep both.
-                CType(MenuGenerator.Toolbar.Tools("Setting"), PopupMenuTool).Tools(MenuGenerator.GetKeyValue(BackgroundOperation.ChangeMaximumSeriesPointCount)).SharedProps.Visible = False
+                CType(MenuGenerator.Toolbar.Tools("Setting"), PopupMenuTool).Tools(MenuGenerator.GetKeyValue(BackgroundOperation.ChangeMaximumCount)).SharedProps.Visible = False
 
             End If
 
@@ -306,12 +306,12 @@ Public MustInherit Class TrendLogBaseForm
     ''' ChangeMaximumSeriesPointCount inside it.
     ''' </summary>
     Protected Overridable Sub CreateToolbarSettingMenu()
-        Dim popupMenu As PopupMenuTool = MenuGenerator.CreateToolBarMenu(Nothing, "Setting", "Setting", TrendLogManager.GetImage(ActionIcon.SeriesSize), False)
+        Dim popupMenu As PopupMenuTool = MenuGenerator.CreateToolBarMenu(Nothing, "Setting", "Setting", TrendLogManager.GetImage(ActionIcon.Setting), False)
 
         popupMenu.Tools.AddTool(MenuGenerator.GetKeyValue(BackgroundOperation.ShowLegend)).InstanceProps.IsFirstInGroup = True
 
-        popupMenu.Tools.AddTool(MenuGenerator.GetKeyValue(BackgroundOperation.LazyScrollbar))
-        Dim tool As ToolBase = popupMenu.Tools.AddTool(MenuGenerator.GetKeyValue(BackgroundOperation.ChangeMaximumSeriesPointCount))
+        popupMenu.Tools.AddTool(MenuGenerator.GetKeyValue(BackgroundOperation.ShowScrollbarOnlyWhenMouseEnter))
+        Dim tool As ToolBase = popupMenu.Tools.AddTool(MenuGenerator.GetKeyValue(BackgroundOperation.ChangeMaximumCount))
         tool.InstanceProps.IsFirstInGroup = True
         tool.InstanceProps.Caption = "Change Maximum Series Point Count"
         AddToolToRibon("Tools", "Settings", popupMenu.Key)
@@ -321,12 +321,12 @@ Public MustInherit Class TrendLogBaseForm
     Private Sub CreateToolbarLineWeightMenu()
         Dim mainMenu As PopupMenuTool = MenuGenerator.CreateToolBarMenu(Nothing, "LineWeight", "Line Weight", TrendLogManager.GetImage(ActionIcon.LineWeight), False)
         AddToolToRibon("Home", "Style", mainMenu.Key)
-        mainMenu.Tools.AddTool(MenuGenerator.GetKeyValue(SeriesOperation.IncreaseSeriesPointSize)).InstanceProps.IsFirstInGroup = True
-        mainMenu.Tools.AddTool(MenuGenerator.GetKeyValue(SeriesOperation.ReduceSeriesPointSize))
+        mainMenu.Tools.AddTool(MenuGenerator.GetKeyValue(SeriesOperation.IncreaseThicknessForAllSeries)).InstanceProps.IsFirstInGroup = True
+        mainMenu.Tools.AddTool(MenuGenerator.GetKeyValue(SeriesOperation.ReduceThicknessForAllSeries))
         Dim popupMenu As PopupMenuTool = MenuGenerator.CreateToolBarMenu(mainMenu, "ChangeAllAxisToLineWeightMenu", String.Format("All the Axis", ""), Nothing, True)
-        AddToolByType(Of SeriesLineWeight)(popupMenu, Nothing, MenuGenerator.GetKeyValue(AxisOperation.ChangeLineWeight), True, False, GetType(SeriesLineWeight).Name)
+        AddToolByType(Of SeriesLineWeight)(popupMenu, Nothing, MenuGenerator.GetKeyValue(AxisOperation.ChangeAllAxisToLineWeight), True, False, GetType(SeriesLineWeight).Name)
         popupMenu = MenuGenerator.CreateToolBarMenu(mainMenu, "ChangeAllSeriesToLineWeightMenu", String.Format("All the Series", ""), Nothing, True)
-        AddToolByType(Of SeriesLineWeight)(popupMenu, Nothing, MenuGenerator.GetKeyValue(SeriesOperation.ChangeAllSeriesSizeTo), True, False, GetType(SeriesLineWeight).Name)
+        AddToolByType(Of SeriesLineWeight)(popupMenu, Nothing, MenuGenerator.GetKeyValue(SeriesOperation.ChangeAllSeriesToLineWeight), True, False, GetType(SeriesLineWeight).Name)
         AddToolByTypeToSeries(Of SeriesLineWeight)(mainMenu, "ChangeLineWeightMenu", MenuGenerator.GetKeyValue(SeriesOperation.ChangeLineWeight), True, False, GetType(SeriesLineWeight).Name)
     End Sub
 
@@ -334,20 +334,20 @@ Public MustInherit Class TrendLogBaseForm
         Dim mainMenu As PopupMenuTool
         ' MainMenu must already exist, which CreateMenu ensures.
         mainMenu = CType(UltraToolbarsManager1.Tools("MainMenu"), PopupMenuTool)
-        Dim tool As ToolBase = MenuGenerator.AddButtonTool(mainMenu, BackgroundOperation.VerticalZoomIn, "Zoom In (Vertical)", Shortcut.CtrlT, True, TrendLogManager.GetImage(ActionIcon.ZoomInV), True)
+        Dim tool As ToolBase = MenuGenerator.AddButtonTool(mainMenu, BackgroundOperation.ZoomInVertical, "Zoom In (Vertical)", Shortcut.CtrlT, True, TrendLogManager.GetImage(ActionIcon.ZoomInVertical), True)
         AddToolToRibon("Home", "Zoom", tool.Key)
-        tool = MenuGenerator.AddButtonTool(mainMenu, BackgroundOperation.HorizontalZoomIn, "Zoom In (Horizontal)", Shortcut.CtrlG, False, TrendLogManager.GetImage(ActionIcon.ZoomInH), True)
+        tool = MenuGenerator.AddButtonTool(mainMenu, BackgroundOperation.ZoomInHorizontal, "Zoom In (Horizontal)", Shortcut.CtrlG, False, TrendLogManager.GetImage(ActionIcon.ZoomInHorizontal), True)
         AddToolToRibon("Home", "Zoom", tool.Key)
 
-        Dim subMenu As PopupMenuTool = MenuGenerator.CreateToolBarMenu(Nothing, "Zoom", "Range and Zoom", TrendLogManager.GetImage(ActionIcon.ZoomInOut), False)
-        subMenu.Tools.AddTool(MenuGenerator.GetKeyValue(BackgroundOperation.ChangeRange))
+        Dim subMenu As PopupMenuTool = MenuGenerator.CreateToolBarMenu(Nothing, "Zoom", "Range and Zoom", TrendLogManager.GetImage(ActionIcon.Range), False)
+        subMenu.Tools.AddTool(MenuGenerator.GetKeyValue(BackgroundOperation.AutoRange))
         AddToolToRibon("Home", "Zoom", subMenu.Key)
         ' The range list takes the vertical axes present at this moment.
-        MenuGenerator.CreateAxisToolbarSpecailItemMenu(subMenu, RangeMenu, "Change Value Range", AxisOperation.ChangeRange, Nothing, True, "Axis '{0}'...", TrendLogManager.GetAxisInfos(TrendLogManager.AxisList.Vertical))
+        MenuGenerator.CreateAxisToolbarSpecailItemMenu(subMenu, RangeMenu, "Change Value Range", AxisOperation.ChangeValueRange, Nothing, True, "Axis '{0}'...", TrendLogManager.GetAxisInfos(TrendLogManager.AxisList.Vertical))
 
-        tool = MenuGenerator.AddButtonTool(mainMenu, BackgroundOperation.VerticalZoomOut, "Zoom Out (Vertical)", Shortcut.CtrlU, False, TrendLogManager.GetImage(ActionIcon.ZoomOutV), True)
+        tool = MenuGenerator.AddButtonTool(mainMenu, BackgroundOperation.ZoomOutVertical, "Zoom Out (Vertical)", Shortcut.CtrlU, False, TrendLogManager.GetImage(ActionIcon.ZoomOutVertical), True)
         AddToolToRibon("Home", "Zoom", tool.Key)
-        tool = MenuGenerator.AddButtonTool(mainMenu, BackgroundOperation.HorizontalZoomOut, "Zoom Out (Horizontal)", Shortcut.CtrlJ, False, TrendLogManager.GetImage(ActionIcon.ZoomOutH), True)
+        tool = MenuGenerator.AddButtonTool(mainMenu, BackgroundOperation.ZoomOutHorizontal, "Zoom Out (Horizontal)", Shortcut.CtrlJ, False, TrendLogManager.GetImage(ActionIcon.ZoomOutHorizontal), True)
         AddToolToRibon("Home", "Zoom", tool.Key)
 
     End Sub
@@ -356,11 +356,11 @@ Public MustInherit Class TrendLogBaseForm
         Dim menu As PopupMenuTool = MenuGenerator.CreateToolBarMenu(Nothing, ColorMenu, "Change Color", TrendLogManager.GetImage(ActionIcon.Color), True)
         AddToolToRibon("Home", "Style", menu.Key)
         Dim backgroundMenu As PopupMenuTool = MenuGenerator.CreateToolBarMenu(menu, "ColorMenuBack", "Change Background Color", Nothing, False)
-        backgroundMenu.Tools.AddTool(MenuGenerator.GetKeyValue(BackgroundOperation.WhiteBackground)).InstanceProps.Caption = "White"
-        backgroundMenu.Tools.AddTool(MenuGenerator.GetKeyValue(BackgroundOperation.BlackBackground)).InstanceProps.Caption = "Black"
-        backgroundMenu.Tools.AddTool(MenuGenerator.GetKeyValue(BackgroundOperation.CustomizeBackgroundColor))
+        backgroundMenu.Tools.AddTool(MenuGenerator.GetKeyValue(BackgroundOperation.ChangeColorToWhite)).InstanceProps.Caption = "White"
+        backgroundMenu.Tools.AddTool(MenuGenerator.GetKeyValue(BackgroundOperation.ChangeColorToBlack)).InstanceProps.Caption = "Black"
+        backgroundMenu.Tools.AddTool(MenuGenerator.GetKeyValue(BackgroundOperation.ChangeColor))
         backgroundMenu.Tools.AddTool(MenuGenerator.GetKeyValue(BackgroundOperation.ChangeLineColor))
-        backgroundMenu.Tools.AddTool(MenuGenerator.GetKeyValue(BackgroundOperation.ChangeRectangleColor))
+        backgroundMenu.Tools.AddTool(MenuGenerator.GetKeyValue(BackgroundOperation.ChangeMouseColor))
 
         Dim seriesMenu As PopupMenuTool = MenuGenerator.CreateToolBarMenu(menu, "ChangeSeriesColorMenu", "Change Series Color", Nothing, True)
 
@@ -373,18 +373,18 @@ Public MustInherit Class TrendLogBaseForm
     Private Sub CreateToolbarAlignMenu()
         ' The "&SpecialList" key makes BeforeToolDropdown refresh each item every time the menu
         ' opens.
-        Dim mainSubMenu As PopupMenuTool = MenuGenerator.CreateToolBarMenu(Nothing, "AxisToolBarMenu&SpecialList", "Axis", TrendLogManager.GetImage(ActionIcon.AutoAlignAxis), False)
+        Dim mainSubMenu As PopupMenuTool = MenuGenerator.CreateToolBarMenu(Nothing, "AxisToolBarMenu&SpecialList", "Axis", TrendLogManager.GetImage(ActionIcon.Align), False)
         ' Align entries appear only with axis grouping enabled. The target list is the horizontal
         ' axes, or the vertical group-action axes when HorizontalGroupActionAlwaysOn is False.
         If TrendLogManager.IsAxisGroupEnabled Then
-            MenuGenerator.AddStateButtonTool(mainSubMenu, BackgroundOperation.AlignAxes, "Auto Align Axis", Shortcut.CtrlA, False, Nothing, False)
+            MenuGenerator.AddStateButtonTool(mainSubMenu, BackgroundOperation.AutoAlignAxis, "Auto Align Axis", Shortcut.CtrlA, False, Nothing, False)
             If TrendLogManager.HorizontalGroupActionAlwaysOn Then
-                MenuGenerator.CreateAxisToolbarSpecailItemMenu(mainSubMenu, AlignMenu, "Align Axis by Value", AxisOperation.AlignAxis, Nothing, False, "to Axis '{0}'", TrendLogManager.GetAxisInfos(TrendLogManager.AxisList.Horizontal))
+                MenuGenerator.CreateAxisToolbarSpecailItemMenu(mainSubMenu, AlignMenu, "Align Axis by Value", AxisOperation.Align, Nothing, False, "to Axis '{0}'", TrendLogManager.GetAxisInfos(TrendLogManager.AxisList.Horizontal))
             Else
-                MenuGenerator.CreateAxisToolbarSpecailItemMenu(mainSubMenu, AlignMenu, "Align Axis by Value", AxisOperation.AlignAxis, Nothing, False, "to Axis '{0}'", TrendLogManager.GetAxisInfos(TrendLogManager.AxisList.VerticalGroupAction))
+                MenuGenerator.CreateAxisToolbarSpecailItemMenu(mainSubMenu, AlignMenu, "Align Axis by Value", AxisOperation.Align, Nothing, False, "to Axis '{0}'", TrendLogManager.GetAxisInfos(TrendLogManager.AxisList.Vertical Or TrendLogManager.AxisList.Grouped))
             End If
         End If
-        Dim toolItem As ToolBase = mainSubMenu.Tools.AddTool(MenuGenerator.GetKeyValue(BackgroundOperation.DisplayMultipleVerticalAxis))
+        Dim toolItem As ToolBase = mainSubMenu.Tools.AddTool(MenuGenerator.GetKeyValue(BackgroundOperation.ShowMultipleVerticalAxes))
         toolItem.InstanceProps.IsFirstInGroup = True
         AddToolToRibon("Home", "Align", mainSubMenu.Key)
     End Sub
@@ -397,24 +397,24 @@ Public MustInherit Class TrendLogBaseForm
         Dim category As New RibbonGroup("Data")
         UltraToolbarsManager1.Ribbon.Tabs("Home").Groups.Add(category)
 
-        Dim tool As ToolBase = MenuGenerator.AddButtonTool(mainMenu, BackgroundOperation.LoadDataSource, "Reload", Shortcut.None, False, TrendLogManager.GetImage(ActionIcon.Refresh), True)
+        Dim tool As ToolBase = MenuGenerator.AddButtonTool(mainMenu, BackgroundOperation.ReloadData, "Reload", Shortcut.None, False, TrendLogManager.GetTrendLogImage("ReloadData"), True)
         AddToolToRibon("Home", "Data", tool.Key)
-        tool = MenuGenerator.AddButtonTool(mainMenu, BackgroundOperation.ClearSeriesAll, "Clear All Series", Shortcut.None, False, TrendLogManager.GetImage(ActionIcon.ClearAll), True)
+        tool = MenuGenerator.AddButtonTool(mainMenu, BackgroundOperation.ClearData, "Clear All Series", Shortcut.None, False, TrendLogManager.GetImage(ActionIcon.Clear), True)
         AddToolToRibon("Home", "Data", tool.Key)
     End Sub
 
     Private Sub CreateToolbarLinePatternMenu()
-        Dim popupMenu As PopupMenuTool = MenuGenerator.CreateToolBarMenu(Nothing, "ChangeLinePatternMenu", "Line Pattern", TrendLogManager.GetImage(ActionIcon.DashStyle), False)
+        Dim popupMenu As PopupMenuTool = MenuGenerator.CreateToolBarMenu(Nothing, "ChangeLinePatternMenu", "Line Pattern", TrendLogManager.GetImage(ActionIcon.LinePattern), False)
         AddToolByTypeToSeries(Of SeriesLinePattern)(popupMenu, DashStyleMenu, MenuGenerator.GetKeyValue(SeriesOperation.ChangeLinePattern), True, False, GetType(SeriesLinePattern).Name)
         AddToolToRibon("Home", "Style", popupMenu.Key)
     End Sub
 
     Private Sub CreateToolbarLineStyleMenu()
         ' LineStyle
-        Dim mainMenu As PopupMenuTool = MenuGenerator.CreateToolBarMenu(Nothing, "ChangeLineStyleMenu", "Line Style", TrendLogManager.GetImage(ActionIcon.LineType), False)
+        Dim mainMenu As PopupMenuTool = MenuGenerator.CreateToolBarMenu(Nothing, "ChangeLineStyleMenu", "Line Style", TrendLogManager.GetImage(ActionIcon.Style), False)
         ' LineStyle: All Series
         Dim subMenu As PopupMenuTool = MenuGenerator.CreateToolBarMenu(mainMenu, "ChangeAllSeriesToLineStyleMenu", String.Format("All the Series", ""), Nothing, True)
-        AddToolByType(Of SeriesLineStyle)(subMenu, Nothing, MenuGenerator.GetKeyValue(SeriesOperation.ChangeAllSeriesTo), True, False, GetType(SeriesLineStyle).Name)
+        AddToolByType(Of SeriesLineStyle)(subMenu, Nothing, MenuGenerator.GetKeyValue(SeriesOperation.ChangeAllSeriesToLineStyle), True, False, GetType(SeriesLineStyle).Name)
         ' LineStyle: Separate Series    
         AddToolByTypeToSeries(Of SeriesLineStyle)(mainMenu, LineStyleMenu, MenuGenerator.GetKeyValue(SeriesOperation.ChangeLineStyle), True, False, GetType(SeriesLineStyle).Name)
         AddToolToRibon("Home", "Style", mainMenu.Key)
@@ -422,7 +422,7 @@ Public MustInherit Class TrendLogBaseForm
 
     Private Sub CreateToolbarPointPatternMenu()
         Dim popupMenu As PopupMenuTool = MenuGenerator.CreateToolBarMenu(Nothing, "ChangePointPatternMenu", "Point Pattern", TrendLogManager.GetImage(ActionIcon.PointPattern), False)
-        popupMenu.Tools.AddTool(MenuGenerator.GetKeyValue(BackgroundOperation.ShowPoints))
+        popupMenu.Tools.AddTool(MenuGenerator.GetKeyValue(BackgroundOperation.ShowSeriesPoint))
         AddToolByTypeToSeries(Of SeriesPointPattern)(popupMenu, SeriesShapeMenu, MenuGenerator.GetKeyValue(SeriesOperation.ChangePointPattern), False, False, GetType(SeriesPointPattern).Name)
         AddToolToRibon("Home", "Style", popupMenu.Key)
     End Sub
@@ -514,17 +514,17 @@ Public MustInherit Class TrendLogBaseForm
     Private Sub CreateAxisMenu()
         Dim mainMenu As PopupMenuTool = CType(UltraToolbarsManager1.Tools("AxisMenu"), PopupMenuTool)
         Dim menu As PopupMenuTool = MenuGenerator.CreateToolBarMenu(mainMenu, "ChangeColorAxisBase", "Change Color", Nothing, True)
-        AddToolByType(Of LiveColorSet)(menu, Nothing, MenuGenerator.GetKeyValue(AxisOperation.ChangeAxisColor), False, False, GetType(LiveColorSet).Name)
-        MenuGenerator.AddButtonTool(mainMenu, AxisOperation.ChangeRange, "Change Value Range...", Shortcut.None, True)
-        MenuGenerator.AddButtonTool(mainMenu, AxisOperation.IncreaseAxisThickness, "Increase Line Weight", Shortcut.None, False)
-        MenuGenerator.AddButtonTool(mainMenu, AxisOperation.ReduceAxisThickness, "Reduce Line Weight", Shortcut.None, False)
+        AddToolByType(Of LiveColorSet)(menu, Nothing, MenuGenerator.GetKeyValue(AxisOperation.ChangeColor), False, False, GetType(LiveColorSet).Name)
+        MenuGenerator.AddButtonTool(mainMenu, AxisOperation.ChangeValueRange, "Change Value Range...", Shortcut.None, True)
+        MenuGenerator.AddButtonTool(mainMenu, AxisOperation.IncreaseThickness, "Increase Line Weight", Shortcut.None, False)
+        MenuGenerator.AddButtonTool(mainMenu, AxisOperation.ReduceThickness, "Reduce Line Weight", Shortcut.None, False)
         ' A customized image takes priority. Without one, the application's default image is used.
         Dim obj As Object = CustomizablePropertyManager.GetPropertyValue(GetType(TrendLogBaseForm), "ZoomIn")
         MenuGenerator.AddButtonTool(mainMenu, AxisOperation.ZoomIn, "Zoom In", Shortcut.None, True, If(obj IsNot Nothing, obj.Clone, GplApplication.GetApplicationImage("ZoomIn").Clone))
         obj = CustomizablePropertyManager.GetPropertyValue(GetType(TrendLogBaseForm), "ZoomOut")
         MenuGenerator.AddButtonTool(mainMenu, AxisOperation.ZoomOut, "Zoom Out", Shortcut.None, False, If(obj IsNot Nothing, obj.Clone, GplApplication.GetApplicationImage("ZoomOut").Clone))
         If TrendLogManager.IsAxisGroupEnabled Then
-            MenuGenerator.AddButtonTool(mainMenu, AxisOperation.AlignAxis, "Align by Value", Shortcut.None, True, Nothing)
+            MenuGenerator.AddButtonTool(mainMenu, AxisOperation.Align, "Align by Value", Shortcut.None, True, Nothing)
         End If
 
     End Sub
@@ -537,11 +537,11 @@ Public MustInherit Class TrendLogBaseForm
         Dim menu As PopupMenuTool = MenuGenerator.CreateToolBarMenu(mainMenu, "ChangeColorBase", "Change Color", Nothing, True)
         AddToolByType(Of LiveColorSet)(menu, Nothing, MenuGenerator.GetKeyValue(SeriesOperation.ChangeColor), False, False, GetType(KnownColor).Name)
         MenuGenerator.AddButtonTool(mainMenu, SeriesOperation.ChangePointColor, "Change Point Color...", Shortcut.None, False)
-        MenuGenerator.AddButtonTool(mainMenu, SeriesOperation.ChangeSeriesMaximumLength, "Change Maximum Count...", Shortcut.None, False)
-        MenuGenerator.AddButtonTool(mainMenu, SeriesOperation.IncreaseSeriesPointSize, "Increase Line Weight For All The Series", Shortcut.CtrlI, False)
-        MenuGenerator.AddButtonTool(mainMenu, SeriesOperation.ReduceSeriesPointSize, "Reduce Line Weight For All The Series", Shortcut.CtrlR, False)
-        MenuGenerator.AddButtonTool(mainMenu, SeriesOperation.ClearSeries, "Clear", Shortcut.None, True)
-        MenuGenerator.AddStateButtonTool(mainMenu, SeriesOperation.ShowHideSeries, "Show/Hide", Shortcut.None, True)
+        MenuGenerator.AddButtonTool(mainMenu, SeriesOperation.ChangeMaximumCount, "Change Maximum Count...", Shortcut.None, False)
+        MenuGenerator.AddButtonTool(mainMenu, SeriesOperation.IncreaseThicknessForAllSeries, "Increase Line Weight For All The Series", Shortcut.CtrlI, False)
+        MenuGenerator.AddButtonTool(mainMenu, SeriesOperation.ReduceThicknessForAllSeries, "Reduce Line Weight For All The Series", Shortcut.CtrlR, False)
+        MenuGenerator.AddButtonTool(mainMenu, SeriesOperation.Clear, "Clear", Shortcut.None, True)
+        MenuGenerator.AddStateButtonTool(mainMenu, SeriesOperation.Hide, "Show/Hide", Shortcut.None, True)
 
         MenuGenerator.AddStateButtonTool(Nothing, SeriesOperation.ChangeLineWeight, "Change Line Weight...", Shortcut.None, False)
         menu = MenuGenerator.CreateToolBarMenu(mainMenu, "ChangeLineWeightBase", "Change Line Weight", Nothing, True)
@@ -575,48 +575,48 @@ Public MustInherit Class TrendLogBaseForm
         CustomizexMenuItems(mainMenu)
 
         ' Import Configuration from File
-        Dim tool As ToolBase = MenuGenerator.AddButtonTool(mainMenu, BackgroundOperation.ImportConfiguration, "Import Configuration from File", Shortcut.None, True, GplApplication.GetApplicationImage("Open").Clone, True)
+        Dim tool As ToolBase = MenuGenerator.AddButtonTool(mainMenu, BackgroundOperation.ImportConfig, "Import Configuration from File", Shortcut.None, True, GplApplication.GetApplicationImage("Open").Clone, True)
         AddToolToRibon("Tools", "Configuration", tool.Key)
 
         ' Export Configuration to File
-        tool = MenuGenerator.AddButtonTool(mainMenu, BackgroundOperation.ExportConfiguration, "Export Configuration to File", Shortcut.None, False, GplApplication.GetApplicationImage("Save").Clone, True)
+        tool = MenuGenerator.AddButtonTool(mainMenu, BackgroundOperation.ExportConfig, "Export Configuration to File", Shortcut.None, False, GplApplication.GetApplicationImage("Save").Clone, True)
         AddToolToRibon("Tools", "Configuration", tool.Key)
 
         ' Export Data to File
-        tool = MenuGenerator.AddButtonTool(mainMenu, BackgroundOperation.ExportSeries, "Export Data to File", Shortcut.None, False, TrendLogManager.GetImage(ActionIcon.Export), True)
+        tool = MenuGenerator.AddButtonTool(mainMenu, BackgroundOperation.ExportData, "Export Data to File", Shortcut.None, False, TrendLogManager.GetImage(ActionIcon.Export), True)
         AddToolToRibon("Tools", "Data", tool.Key)
 
-        tool = MenuGenerator.AddButtonTool(mainMenu, BackgroundOperation.PreviousView, "Previous View", Shortcut.CtrlM, True, TrendLogManager.GetImage(ActionIcon.Backward), True)
+        tool = MenuGenerator.AddButtonTool(mainMenu, BackgroundOperation.PreviousView, "Previous View", Shortcut.CtrlM, True, TrendLogManager.GetImage(ActionIcon.PreviousView), True)
         AddToolToRibon("Home", "View", tool.Key)
-        tool = MenuGenerator.AddButtonTool(mainMenu, BackgroundOperation.NextView, "Next View", Shortcut.CtrlN, False, TrendLogManager.GetImage(ActionIcon.Forward), True)
+        tool = MenuGenerator.AddButtonTool(mainMenu, BackgroundOperation.NextView, "Next View", Shortcut.CtrlN, False, TrendLogManager.GetImage(ActionIcon.NextView), True)
         AddToolToRibon("Home", "View", tool.Key)
-        tool = MenuGenerator.AddButtonTool(mainMenu, BackgroundOperation.InitialView, "Initial View", Shortcut.CtrlW, False, TrendLogManager.GetImage(ActionIcon.Original), True)
+        tool = MenuGenerator.AddButtonTool(mainMenu, BackgroundOperation.InitialView, "Initial View", Shortcut.CtrlW, False, TrendLogManager.GetImage(ActionIcon.InitialView), True)
         AddToolToRibon("Home", "View", tool.Key)
 
-        MenuGenerator.AddButtonTool(mainMenu, BackgroundOperation.WhiteBackground, "Background Color to White", Shortcut.None, True)
-        MenuGenerator.AddButtonTool(mainMenu, BackgroundOperation.BlackBackground, "Background Color to Black", Shortcut.None, False)
-        MenuGenerator.AddButtonTool(mainMenu, BackgroundOperation.CustomizeBackgroundColor, "Customize Background Color...", Shortcut.None, False)
-        MenuGenerator.AddButtonTool(mainMenu, BackgroundOperation.ChangeRectangleColor, "Change Mouse Rectangle Color...", Shortcut.None, False)
+        MenuGenerator.AddButtonTool(mainMenu, BackgroundOperation.ChangeColorToWhite, "Background Color to White", Shortcut.None, True)
+        MenuGenerator.AddButtonTool(mainMenu, BackgroundOperation.ChangeColorToBlack, "Background Color to Black", Shortcut.None, False)
+        MenuGenerator.AddButtonTool(mainMenu, BackgroundOperation.ChangeColor, "Customize Background Color...", Shortcut.None, False)
+        MenuGenerator.AddButtonTool(mainMenu, BackgroundOperation.ChangeMouseColor, "Change Mouse Rectangle Color...", Shortcut.None, False)
         MenuGenerator.AddButtonTool(mainMenu, BackgroundOperation.ChangeLineColor, "Background Line Color...", Shortcut.None, False)
-        MenuGenerator.AddButtonTool(mainMenu, BackgroundOperation.PointInfoDisplayMode, "Change Invalid Point Display Mode...", Shortcut.None, False)
-        MenuGenerator.AddButtonTool(mainMenu, BackgroundOperation.ChangeMaximumSeriesPointCount, "Change Maximum Count...", Shortcut.None, False)
-        tool = MenuGenerator.AddStateButtonTool(mainMenu, BackgroundOperation.StopSync, "Pause", Shortcut.CtrlP, True, TrendLogManager.GetImage(ActionIcon.Pause), True)
+        MenuGenerator.AddButtonTool(mainMenu, BackgroundOperation.ChangeInvalidPointDisplayMode, "Change Invalid Point Display Mode...", Shortcut.None, False)
+        MenuGenerator.AddButtonTool(mainMenu, BackgroundOperation.ChangeMaximumCount, "Change Maximum Count...", Shortcut.None, False)
+        tool = MenuGenerator.AddStateButtonTool(mainMenu, BackgroundOperation.Pause, "Pause", Shortcut.CtrlP, True, TrendLogManager.GetImage(ActionIcon.Pause), True)
         AddToolToRibon("Home", "View", tool.Key)
         MenuGenerator.AddStateButtonTool(mainMenu, BackgroundOperation.ShowLegend, "Show Legend", Shortcut.CtrlL, False)
-        MenuGenerator.AddStateButtonTool(mainMenu, BackgroundOperation.ShowPoints, "Show Series Points", Shortcut.CtrlS, False)
-        MenuGenerator.AddStateButtonTool(mainMenu, BackgroundOperation.LazyScrollbar, "Show Scrollbar Only When Mouse Enters", Shortcut.None, False)
-        MenuGenerator.AddStateButtonTool(mainMenu, BackgroundOperation.DisplayMultipleHorizontalAxis, "Show Multiple Horizontal Axes", Shortcut.None, False)
-        MenuGenerator.AddStateButtonTool(mainMenu, BackgroundOperation.DisplayMultipleVerticalAxis, "Show Multiple Vertical Axes", Shortcut.None, False)
+        MenuGenerator.AddStateButtonTool(mainMenu, BackgroundOperation.ShowSeriesPoint, "Show Series Points", Shortcut.CtrlS, False)
+        MenuGenerator.AddStateButtonTool(mainMenu, BackgroundOperation.ShowScrollbarOnlyWhenMouseEnter, "Show Scrollbar Only When Mouse Enters", Shortcut.None, False)
+        MenuGenerator.AddStateButtonTool(mainMenu, BackgroundOperation.ShowMultipleHorizontalAxes, "Show Multiple Horizontal Axes", Shortcut.None, False)
+        MenuGenerator.AddStateButtonTool(mainMenu, BackgroundOperation.ShowMultipleVerticalAxes, "Show Multiple Vertical Axes", Shortcut.None, False)
 
-        MenuGenerator.AddStateButtonTool(mainMenu, BackgroundOperation.ChangeRange, "Auto Range", Shortcut.None, False)
+        MenuGenerator.AddStateButtonTool(mainMenu, BackgroundOperation.AutoRange, "Auto Range", Shortcut.None, False)
         If TrendLogManager.IsAxisGroupEnabled Then
-            MenuGenerator.AddStateButtonTool(mainMenu, BackgroundOperation.AlignAxes, "Auto Align Axes", Shortcut.None, False)
+            MenuGenerator.AddStateButtonTool(mainMenu, BackgroundOperation.AutoAlignAxis, "Auto Align Axes", Shortcut.None, False)
         End If
 
         ' The "&SpecialList" key makes BeforeToolDropdown refresh each series item's show/hide
         ' state every time the menu opens.
         Dim axisInfoList As PopupMenuTool = MenuGenerator.CreateToolBarMenu(Nothing, "Hide&SpecialList", "Show/Hide", TrendLogManager.GetImage(ActionIcon.Hide), False)
-        MenuGenerator.CreateSeriesSpecailStateItemMenu(axisInfoList, SeriesHideMenu, "Hide", SeriesOperation.ShowHideSeries, Nothing, False, "Series '{0}'")
+        MenuGenerator.CreateSeriesSpecailStateItemMenu(axisInfoList, SeriesHideMenu, "Hide", SeriesOperation.Hide, Nothing, False, "Series '{0}'")
         AddToolToRibon("Home", "View", axisInfoList.Key)
 
     End Sub

@@ -11,7 +11,7 @@ Namespace Utils
 ''' </summary>
 Public Class DrawingDocumentPrinter
 
-    Private m_DrawingDocument As DrawingDocumentInfo
+    Private m_DrawingDocument As DrawingDocumentController
 
     Private WithEvents m_PrintDocument As PrintDocument
 
@@ -31,7 +31,7 @@ Public Class DrawingDocumentPrinter
         End Get
     End Property
 
-    Public Sub New(drawingDocument As DrawingDocumentInfo, document As PrintDocument)
+    Public Sub New(drawingDocument As DrawingDocumentController, document As PrintDocument)
         Me.m_DrawingDocument = drawingDocument
         Me.m_PrintDocument = document
     End Sub

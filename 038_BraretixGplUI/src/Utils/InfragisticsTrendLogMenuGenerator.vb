@@ -491,20 +491,20 @@ Namespace Utils
             ' ChangeRange sits in its own Select, apart from the value-dependent checks below.
             Select Case tKey
 
-                Case AxisOperation.ChangeRange.ToString()
+                Case AxisOperation.ChangeValueRange.ToString()
                     item.SharedProps.Enabled = Not Me.TrendLogManager.AutoRange
 
             End Select
 
             Select Case tKey
 
-                Case AxisOperation.ThicknessDecrease.ToString()
+                Case AxisOperation.ReduceThickness.ToString()
                     ' A thickness of 1 is the minimum, so decreasing is disabled there and also
                     ' when no axis is selected.
                     item.SharedProps.Enabled = value IsNot Nothing AndAlso value.Thickness > 1
                 Case AxisOperation.ZoomIn.ToString(), AxisOperation.ZoomOut.ToString()
                     item.SharedProps.Enabled = Not Me.TrendLogManager.AutoRange AndAlso value IsNot Nothing AndAlso value.IsVertical
-                Case AxisOperation.AlignAxisByValue.ToString()
+                Case AxisOperation.Align.ToString()
                     ' Align-by-value needs a visible scrollbar and auto-align switched off.
                     ' value.Owner is read only after value is known to be non-null.
                     item.SharedProps.Enabled = value IsNot Nothing AndAlso value.ScrollBar IsNot Nothing AndAlso value.ScrollBar.Visible AndAlso Not value.Owner.AutoAlignAxis
@@ -526,12 +526,12 @@ Namespace Utils
             Select Case tKey
                 Case SeriesOperation.ChangePointPattern.ToString()
                     item.SharedProps.Enabled = Me.TrendLogManager.DrawSeriesPoint
-                Case SeriesOperation.ThicknessDecrease.ToString()
+                Case SeriesOperation.ReduceThickness.ToString()
                     ' With no series the enabled state is left as it was.
                     If value IsNot Nothing Then
                         item.SharedProps.Enabled = value.Thickness > 1
                     End If
-                Case SeriesOperation.AllSeriesThicknessDecrease.ToString()
+                Case SeriesOperation.ReduceThicknessForAllSeries.ToString()
                     Dim enabled As Boolean = False
                     For Each series1 As Series In Me.TrendLogManager.Series
                         If series1.Thickness > 1 Then
@@ -540,7 +540,7 @@ Namespace Utils
                         End If
                     Next
                     item.SharedProps.Enabled = enabled
-                Case SeriesOperation.Checked.ToString()
+                Case SeriesOperation.Hide.ToString()
 
                     Dim stateButton As StateButtonTool = TryCast(item, Infragistics.Win.UltraWinToolbars.StateButtonTool)
                     If stateButton IsNot Nothing AndAlso value IsNot Nothing Then
@@ -572,26 +572,26 @@ Namespace Utils
                 Case BackgroundOperation.AutoRange.ToString()
                     Dim tool As StateButtonTool = CType(item, StateButtonTool)
                     tool.Checked = Me.TrendLogManager.AutoRange
-                Case BackgroundOperation.LegendOn.ToString()
+                Case BackgroundOperation.ShowLegend.ToString()
                     Dim tool As StateButtonTool = CType(item, StateButtonTool)
                     tool.Checked = Me.TrendLogManager.LegendOn
-                Case BackgroundOperation.DrawSeriesPoint.ToString()
+                Case BackgroundOperation.ShowSeriesPoint.ToString()
                     Dim tool As StateButtonTool = CType(item, StateButtonTool)
                     tool.Checked = Me.TrendLogManager.DrawSeriesPoint
-                Case BackgroundOperation.DynamciScrollBarDrawing.ToString()
+                Case BackgroundOperation.ShowScrollbarOnlyWhenMouseEnter.ToString()
                     Dim tool As StateButtonTool = CType(item, StateButtonTool)
                     tool.Checked = Me.TrendLogManager.DynamicScrollBarDrawing
-                Case BackgroundOperation.MultipleHorizontalAxisPaint.ToString()
+                Case BackgroundOperation.ShowMultipleHorizontalAxes.ToString()
                     ' The multiple-axis toggles are hidden while there is only one axis of that
                     ' direction.
                     item.SharedProps.Visible = Me.TrendLogManager.HorizontalAxis.Count > 1
                     Dim tool As StateButtonTool = CType(item, StateButtonTool)
                     tool.Checked = Me.TrendLogManager.MultipleHorizontalAxisPaint
-                Case BackgroundOperation.MultipleVerticalAxisPaint.ToString()
+                Case BackgroundOperation.ShowMultipleVerticalAxes.ToString()
                     item.SharedProps.Visible = Me.TrendLogManager.VerticalAxis.Count > 1
                     Dim tool As StateButtonTool = CType(item, StateButtonTool)
                     tool.Checked = Me.TrendLogManager.MultipleVerticalAxisPaint
-                Case BackgroundOperation.ZoomInAllVerticalAxis.ToString(), BackgroundOperation.ZoomOutAllVerticalAxis.ToString()
+                Case BackgroundOperation.ZoomInVertical.ToString(), BackgroundOperation.ZoomOutVertical.ToString()
                     item.SharedPropsInternal.Enabled = Not Me.TrendLogManager.AutoRange
                 Case BackgroundOperation.AutoAlignAxis.ToString()
                     Dim tool As StateButtonTool = CType(item, StateButtonTool)
@@ -646,9 +646,9 @@ Namespace Utils
             Select Case tKey
                 Case BackgroundOperation.ExportData.ToString()
                     Me.TrendLogManager.ExportData()
-                Case BackgroundOperation.ExportConfiguration.ToString()
+                Case BackgroundOperation.ExportConfig.ToString()
                     Me.TrendLogManager.ExportConfig()
-                Case BackgroundOperation.ImportConfiguration.ToString()
+                Case BackgroundOperation.ImportConfig.ToString()
                     Me.TrendLogManager.ImportConfig()
                 Case BackgroundOperation.PreviousView.ToString()
                     Me.TrendLogManager.PreviousView()
@@ -656,17 +656,17 @@ Namespace Utils
                     Me.TrendLogManager.NextView()
                 Case BackgroundOperation.InitialView.ToString()
                     Me.TrendLogManager.InitialView()
-                Case BackgroundOperation.ChangeBackColorWhite.ToString()
+                Case BackgroundOperation.ChangeColorToWhite.ToString()
                     Me.TrendLogManager.ChangeBackColor(Color.White)
-                Case BackgroundOperation.ChangeBackColorBlack.ToString()
+                Case BackgroundOperation.ChangeColorToBlack.ToString()
                     Me.TrendLogManager.ChangeBackColor(Color.Black)
-                Case BackgroundOperation.ChangeBackColor.ToString()
+                Case BackgroundOperation.ChangeColor.ToString()
                     Me.TrendLogManager.ChangeBackColor()
-                Case BackgroundOperation.ChangeMouseMoveRectangleColor.ToString()
+                Case BackgroundOperation.ChangeMouseColor.ToString()
                     Me.TrendLogManager.ChangeMouseMoveRectangleColor()
-                Case BackgroundOperation.ChangeBackLineColor.ToString()
+                Case BackgroundOperation.ChangeLineColor.ToString()
                     Me.TrendLogManager.ChangeBackLineColor()
-                Case BackgroundOperation.ChangeInvalidPointFromConnectionToLine.ToString()
+                Case BackgroundOperation.ChangeInvalidPointDisplayMode.ToString()
                     Me.TrendLogManager.ChangeInvalidPointMode()
                 Case BackgroundOperation.ChangeMaximumCount.ToString()
                     Me.TrendLogManager.ChangeMaximumCount()
@@ -678,27 +678,27 @@ Namespace Utils
                 Case BackgroundOperation.AutoRange.ToString()
                     Me.TrendLogManager.AutoRange = Not Me.TrendLogManager.AutoRange()
 
-                Case BackgroundOperation.LegendOn.ToString()
+                Case BackgroundOperation.ShowLegend.ToString()
                     Me.TrendLogManager.LegendOn = Not Me.TrendLogManager.LegendOn()
-                Case BackgroundOperation.DrawSeriesPoint.ToString()
+                Case BackgroundOperation.ShowSeriesPoint.ToString()
                     Me.TrendLogManager.DrawSeriesPoint = Not Me.TrendLogManager.DrawSeriesPoint()
-                Case BackgroundOperation.DynamciScrollBarDrawing.ToString()
+                Case BackgroundOperation.ShowScrollbarOnlyWhenMouseEnter.ToString()
                     Me.TrendLogManager.DynamicScrollBarDrawing = Not Me.TrendLogManager.DynamicScrollBarDrawing()
-                Case BackgroundOperation.MultipleHorizontalAxisPaint.ToString()
+                Case BackgroundOperation.ShowMultipleHorizontalAxes.ToString()
                     Me.TrendLogManager.MultipleHorizontalAxisPaint = Not Me.TrendLogManager.MultipleHorizontalAxisPaint()
-                Case BackgroundOperation.MultipleVerticalAxisPaint.ToString()
+                Case BackgroundOperation.ShowMultipleVerticalAxes.ToString()
                     Me.TrendLogManager.MultipleVerticalAxisPaint = Not Me.TrendLogManager.MultipleVerticalAxisPaint
                 Case BackgroundOperation.ClearData.ToString()
                     Me.TrendLogManager.ClearData()
                 Case BackgroundOperation.ReloadData.ToString()
                     Me.TrendLogManager.ReloadData()
-                Case BackgroundOperation.ZoomInAllVerticalAxis.ToString()
+                Case BackgroundOperation.ZoomInVertical.ToString()
                     Me.TrendLogManager.ZoomInAllVerticalAxis()
-                Case BackgroundOperation.ZoomOutAllVerticalAxis.ToString()
+                Case BackgroundOperation.ZoomOutVertical.ToString()
                     Me.TrendLogManager.ZoomOutAllVerticalAxis()
-                Case BackgroundOperation.ZoomInAllHorizontalAxis.ToString()
+                Case BackgroundOperation.ZoomInHorizontal.ToString()
                     Me.TrendLogManager.ZoomInAllHorizontalAxis()
-                Case BackgroundOperation.ZoomOutAllHorizontalAxis.ToString()
+                Case BackgroundOperation.ZoomOutHorizontal.ToString()
                     Me.TrendLogManager.ZoomOutAllHorizontalAxis()
             End Select
         End Sub
@@ -742,25 +742,25 @@ Namespace Utils
                     Me.TrendLogManager.ChangeSeriesLineStyle(series, pointPattern)
                 Case SeriesOperation.ChangeAllSeriesToLineStyle.ToString()
                     Me.TrendLogManager.ChangeAllSeriesToLineStyle(pointPattern)
-                Case SeriesOperation.ChangeMaximumSeriesCount.ToString()
+                Case SeriesOperation.ChangeMaximumCount.ToString()
                     Me.TrendLogManager.ChangeSeriesMaximumCount(series)
 
-                Case SeriesOperation.AllSeriesThicknessIncrease.ToString()
+                Case SeriesOperation.ChangeAllSeriesToLineWeight.ToString()
                     Me.TrendLogManager.ChangeAllSeriesToThickness(pointPattern)
-                Case SeriesOperation.ThicknessIncrease.ToString()
+                Case SeriesOperation.ChangeLineWeight.ToString()
                     Me.TrendLogManager.ChangeSeriesThickness(series, pointPattern)
-                Case SeriesOperation.ThicknessLineIncrease.ToString()
-                    Me.TrendLogManager.ChangeSeriesThickness(SeriesLineWeight.Lighter_1, series)
-                Case SeriesOperation.AllSeriesThicknessLineIncrease.ToString()
+                Case SeriesOperation.IncreaseThickness.ToString()
+                    Me.TrendLogManager.ChangeSeriesThickness(CType(series.Thickness + 1, SeriesLineWeight), series)
+                Case SeriesOperation.IncreaseThicknessForAllSeries.ToString()
                     ' All series step by one unit, +1 here and -1 for the decrease case.
                     Me.TrendLogManager.ChangeAllSeriesThickness(1)
-                Case SeriesOperation.ThicknessDecrease.ToString()
-                    Me.TrendLogManager.ChangeSeriesThickness(SeriesLineWeight.Darker_1, series)
-                Case SeriesOperation.AllSeriesThicknessDecrease.ToString()
+                Case SeriesOperation.ReduceThickness.ToString()
+                    Me.TrendLogManager.ChangeSeriesThickness(CType(series.Thickness - 1, SeriesLineWeight), series)
+                Case SeriesOperation.ReduceThicknessForAllSeries.ToString()
                     Me.TrendLogManager.ChangeAllSeriesThickness(-1)
-                Case SeriesOperation.DeleteAllData.ToString()
+                Case SeriesOperation.Clear.ToString()
                     Me.TrendLogManager.ClearSeriesData(series)
-                Case SeriesOperation.Checked.ToString()
+                Case SeriesOperation.Hide.ToString()
                     Me.TrendLogManager.ChangeSeriesVisibility(series)
             End Select
         End Sub
@@ -790,23 +790,23 @@ Namespace Utils
             Select Case keys(1)
                 Case AxisOperation.ChangeName.ToString()
                     Me.TrendLogManager.ChangeAxisName(axis)
-                Case AxisOperation.ChangeAxisColor.ToString()
+                Case AxisOperation.ChangeColor.ToString()
                     Me.TrendLogManager.ChangeAxisColor(axis, pointPattern)
-                Case AxisOperation.ChangeRange.ToString()
+                Case AxisOperation.ChangeValueRange.ToString()
                     Me.TrendLogManager.ChangeAxisValueRange(axis)
 
-                Case AxisOperation.AllAxisThicknessIncrease.ToString()
+                Case AxisOperation.ChangeAllAxisToLineWeight.ToString()
                     Me.TrendLogManager.ChangeAllAxisToThickness(pointPattern)
-                Case AxisOperation.ThicknessLineIncrease.ToString()
+                Case AxisOperation.IncreaseThickness.ToString()
                     Me.TrendLogManager.ChangeAxisThickness(1, axis)
-                Case AxisOperation.ThicknessDecrease.ToString()
+                Case AxisOperation.ReduceThickness.ToString()
                     Me.TrendLogManager.ChangeAxisThickness(-1, axis)
 
                 Case AxisOperation.ZoomIn.ToString()
                     Me.TrendLogManager.ExecuteSingleAxisAction("ZoomIn", "ZoomOut")
                 Case AxisOperation.ZoomOut.ToString()
                     Me.TrendLogManager.ExecuteSingleAxisAction("ZoomOut", "ZoomIn")
-                Case AxisOperation.AlignAxisByValue.ToString()
+                Case AxisOperation.Align.ToString()
                     Me.TrendLogManager.AlignAxisByValue(axis)
 
 
@@ -893,14 +893,14 @@ Namespace Utils
                         ' Thickness 11 and above maps to Darker_6, for example 14 gives Darker_6.
                         ' Lower thicknesses are cast straight to the enum, so the enum's numeric
                         ' values must line up with thickness numbers.
-                        Dim thickeness As SeriesLineWeight = CInt(IIf(value.Thickness >= 11, SeriesLineWeight.Darker_6, value.Thickness))
+                        Dim thickeness As SeriesLineWeight = CInt(IIf(value.Thickness >= 11, SeriesLineWeight.MorePoint, value.Thickness))
                         keyToFind = String.Format("&{0}", thickeness.ToString())
                     Case GetType(LiveColorSet).Name.Equals(metdataTag)
                         ' Color.Name is the member name only for named colours. Any name that is
                         ' not a LiveColorSet member selects the Undefined_Other button instead.
                         keyToFind = value.Color.Name
                         If Not Manager.IsEnumMemberName(Of LiveColorSet)(keyToFind) Then
-                            keyToFind = String.Format("&{0}", LiveColorSet.Undefined_Other.ToString())
+                            keyToFind = String.Format("&{0}", LiveColorSet.Customize.ToString())
                         Else
                             keyToFind = String.Format("&{0}", keyToFind)
 
@@ -940,7 +940,7 @@ Namespace Utils
                     Case GetType(LiveColorSet).Name.Equals(metdataTag)
                         keyToFind = value.Color.Name
                         If Not Manager.IsEnumMemberName(Of LiveColorSet)(keyToFind) Then
-                            keyToFind = String.Format("&{0}", LiveColorSet.Undefined_Other.ToString())
+                            keyToFind = String.Format("&{0}", LiveColorSet.Customize.ToString())
                         Else
                             keyToFind = String.Format("&{0}", keyToFind)
 

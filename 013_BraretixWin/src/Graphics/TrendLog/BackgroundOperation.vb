@@ -159,6 +159,12 @@ Public Enum BackgroundOperation
     ''' </summary>
     <EnumItemAttribute(BackgroundOperation.ExportData, "Export Data", False, True)>
     ExportData
+
+    ''' <summary>
+    ''' The Reload data operation
+    ''' </summary>
+    <EnumItemAttribute(BackgroundOperation.ReloadData, "Reload")>
+    ReloadData
 End Enum
 
 End Namespace

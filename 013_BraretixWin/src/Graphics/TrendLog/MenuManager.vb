@@ -184,6 +184,8 @@ Public Class MenuManager
                 Owner.ZoomInAllHorizontalAxis()
             Case BackgroundOperation.ZoomOutHorizontal.ToString
                 Owner.ZoomOutAllHorizontalAxis()
+            Case BackgroundOperation.ReloadData.ToString
+                Owner.ReloadData()
         End Select
 
     End Sub

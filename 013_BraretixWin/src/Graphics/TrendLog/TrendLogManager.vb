@@ -30,6 +30,10 @@ Namespace Graphics.TrendLog
 
         Public Event PropertyChanged(ByVal sender As Object, ByVal e As PropertyChangedArgs)
         Public Event MenuItemStatusChanged(ByVal sender As Object, ByVal e As PropertyChangedArgs)
+        ''' <summary>
+        ''' Asks the window that owns the chart to carry out an operation the chart cannot do itself (e.g. reload its data).
+        ''' </summary>
+        Public Event ActionRequest(ByVal sender As Object, ByVal e As ActionResquestArgs)
 
 #Region "Trend Log Manager Attributes"
         Public Const HorizontalLineDistance As Single = 36.0!
@@ -2584,6 +2588,12 @@ Namespace Graphics.TrendLog
             Return Nothing
         End Function
 #Region "Export & Import Procedure"
+        ''' <summary>
+        ''' The chart holds no data source: the owning window reloads on the ActionRequest event.
+        ''' </summary>
+        Public Sub ReloadData()
+            RaiseEvent ActionRequest(Me, New ActionResquestArgs(BackgroundOperation.ReloadData))
+        End Sub
         Public Sub ClearData()
 
             For Each item As Series In Series

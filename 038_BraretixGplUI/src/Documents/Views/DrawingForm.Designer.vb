@@ -50,7 +50,7 @@ Partial Class DrawingForm
         Me.editor.GridColor = System.Drawing.Color.FromArgb(CType(CType(224, Byte), Integer), CType(CType(224, Byte), Integer), CType(CType(224, Byte), Integer))
         Me.editor.IsBasicLinkMode = False
         Me.editor.Location = New System.Drawing.Point(0, 0)
-        Me.editor.LockType = Braretix.Gpl.Graphics.EditorLockType.NotLocked
+        Me.editor.LockType = Braretix.Gpl.Graphics.EditorLockType.NoLock
         Me.editor.Name = "editor"
         Me.editor.PageSize = New System.Drawing.Size(1000, 1200)
         Me.editor.ScrollBarLargeChangeRatio = 0.3!

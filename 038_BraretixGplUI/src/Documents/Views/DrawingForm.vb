@@ -443,7 +443,7 @@ Namespace Documents.Views
 
                 ' Task.Run sends the debugger refresh to the thread pool, so loading does not
                 ' block the UI thread.
-                Task.Run(Sub() Me.DocumentController.Application.DevicePlatform.Debugger.UpdateDocument(Me.DocumentController.Document))
+                System.Threading.Tasks.Task.Run(Sub() Me.DocumentController.Application.DevicePlatform.Debugger.UpdateDocument(Me.DocumentController.Document))
             End If
             ' IDocumentView_Show checks this flag, so no debugger refresh is requested before the
             ' page has loaded.
@@ -572,7 +572,7 @@ Namespace Documents.Views
 
             ' This refreshes debug values when an already loaded view is shown again.
             If m_PageLoaded AndAlso Me.DocumentController.Application.DebugActive Then
-                Task.Run(Sub() Me.DocumentController.Application.DevicePlatform.Debugger.UpdateDocument(Me.DocumentController.Document))
+                System.Threading.Tasks.Task.Run(Sub() Me.DocumentController.Application.DevicePlatform.Debugger.UpdateDocument(Me.DocumentController.Document))
             End If
         End Sub
 
@@ -586,13 +586,13 @@ Namespace Documents.Views
 
         Private Sub Lock() Implements IDrawingDocumentView.Lock
             ' Locking also refuses drops, so blocks cannot be added by dragging.
-            Me.editor.LockType = EditorLockType.IsNotEditable
+            Me.editor.LockType = EditorLockType.LockAll
             Me.editor.AllowDrop = False
             Me.m_Locked = True
         End Sub
 
         Private Sub Unlock() Implements IDrawingDocumentView.Unlock
-            Me.editor.LockType = EditorLockType.NotLocked
+            Me.editor.LockType = EditorLockType.NoLock
             Me.editor.AllowDrop = True
             Me.m_Locked = False
         End Sub
