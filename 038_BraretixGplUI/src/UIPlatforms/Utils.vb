@@ -68,7 +68,7 @@ Public Class EditorGenerator
         If TypeOf format.Format.TypeRootNode Is Network.Data.Lon.Drf.EnumTreeNode Then
             Dim enumEditor As New EnumPropertyEditor
 
-            For Each member As PropertyEnumMember In CType(format.Format.TypeRootNode, Network.Data.Lon.Drf.EnumTreeNode).GetMembers
+            For Each member As PropertyEnumMember In CType(format.Format.TypeRootNode, Global.Braretix.Shared.Properties.IEnumMemberProvider).GetMembers
                 enumEditor.CustomEnumItems.Add(New CustomEnumItem(member.NumericValue, member.Name, member.Name))
             Next
 

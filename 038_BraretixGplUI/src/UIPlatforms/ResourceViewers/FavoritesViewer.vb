@@ -822,7 +822,7 @@ Namespace UIPlatforms.ResourceViewers
 
 #Region " IResourceViewer "
 
-    Private ReadOnly Property Control As System.Windows.Forms.Control
+    Private ReadOnly Property Control As System.Windows.Forms.Control Implements IResourceViewer.Control
       Get
         Return Me
       End Get

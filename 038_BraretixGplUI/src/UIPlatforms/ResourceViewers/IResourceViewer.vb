@@ -7,6 +7,10 @@ Namespace UIPlatforms.ResourceViewers
 Public Interface IResourceViewer
     ReadOnly Property ViewerName As String
     ''' <summary>
+    ''' The control that shows the resources (a DataGridView for the grid viewers, which print as tables).
+    ''' </summary>
+    ReadOnly Property Control As System.Windows.Forms.Control
+    ''' <summary>
     ''' Callers should check CanChangeViewMode before setting this.
     ''' </summary>
     Property ViewMode As ResourceViewMode

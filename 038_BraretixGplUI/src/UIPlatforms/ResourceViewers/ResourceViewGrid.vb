@@ -61,6 +61,12 @@ Namespace UIPlatforms.ResourceViewers
 #Region "Abstract and overridable members"
         Public MustOverride ReadOnly Property ViewerName() As String Implements IResourceViewer.ViewerName
 
+        Private ReadOnly Property Control As System.Windows.Forms.Control Implements IResourceViewer.Control
+            Get
+                Return Me
+            End Get
+        End Property
+
         ''' <summary>
         ''' Adds the supported resource types, the columns and the menu tools of the viewer.
         ''' </summary>

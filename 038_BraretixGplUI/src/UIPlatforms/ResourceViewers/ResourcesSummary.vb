@@ -247,7 +247,7 @@ Namespace UIPlatforms.ResourceViewers
         Dim resourceSummaryProperties As New List(Of [Shared].Properties.ObjectProperty)
         ' Wraps the panel in a labelled "Resources Summary" group that cannot be collapsed. The
         ' property list is empty, so the group holds only the grid.
-        Dim resourceSummaryControl As System.Windows.Forms.Control = New Network.Win.UIGeneration.LabelUIStyler() With {.AllowToggleVisibility = False, .PropertyContainerPadding = New System.Windows.Forms.Padding(0, 5, 0, 0)}.StyleGroup(Nothing, gridContainer, resourceSummaryGroup, resourceSummaryProperties)
+        Dim resourceSummaryControl As System.Windows.Forms.Control = New Network.Win.UIGeneration.LabelUIStyler() With {.AllowToggleVisibility = False, .PropertyContainerPadding = New System.Windows.Forms.Padding(0, 5, 0, 0)}.StyleGroup(Nothing, gridContainer, resourceSummaryGroup)
 
         resourceSummaryControl.Dock = DockStyle.Fill
 
