@@ -6,6 +6,7 @@ Namespace Infragistics.Win.UltraWinTree
         Disabled
         [ReadOnly]
         Full
+        CellEditUsingEditor
     End Enum
 
     Public Enum TipStyleCell

@@ -213,5 +213,11 @@ Public Enum ResourceMode
     TestingConfiguration            = 54 * 2 ^ 11
     WithNetworkInputs               = 55 * 2 ^ 11
 
+    ''' <summary>
+    ''' The user may add resources of the type (Add and Add With Options in the resource tree). No
+    ''' file settles the value: it takes the next multiple of 2 ^ 11.
+    ''' </summary>
+    AddWithOptions                  = 56 * 2 ^ 11
+
 End Enum
 End Namespace

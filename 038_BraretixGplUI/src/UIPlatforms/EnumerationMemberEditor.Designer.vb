@@ -105,7 +105,7 @@ Partial Class EnumerationMemberEditor
         Me.npeHighLimit.RangeVisible = False
         Me.npeHighLimit.Size = New System.Drawing.Size(233, 25)
         Me.npeHighLimit.TabIndex = 6
-        Me.npeHighLimit.UnitsDisplayMode = Braretix.Network.Win.UnitsDisplayMode.ShortPrefix
+        Me.npeHighLimit.UnitsDisplayMode = Braretix.Network.Win.UnitsDisplayMode.ShortName
         '
         'npeLowLimit
         '
@@ -116,7 +116,7 @@ Partial Class EnumerationMemberEditor
         Me.npeLowLimit.RangeVisible = False
         Me.npeLowLimit.Size = New System.Drawing.Size(233, 25)
         Me.npeLowLimit.TabIndex = 6
-        Me.npeLowLimit.UnitsDisplayMode = Braretix.Network.Win.UnitsDisplayMode.ShortPrefix
+        Me.npeLowLimit.UnitsDisplayMode = Braretix.Network.Win.UnitsDisplayMode.ShortName
         '
         'rbFixedValue
         '

@@ -80,9 +80,9 @@ Namespace UIPlatforms.Common
             Dim objectTypes As ObjectTypes()
             Select Case command
                 Case ObjectCommand.Auto, ObjectCommand.EmergencyAuto
-                    objectTypes = New ObjectTypes() {ObjectTypes.ObjectValueType}
+                    objectTypes = New ObjectTypes() {UIPlatforms.ObjectTypes.ObjectValueType}
                 Case Else
-                    objectTypes = New ObjectTypes() {ObjectTypes.Analog, ObjectTypes.Binary, ObjectTypes.MultiState}
+                    objectTypes = New ObjectTypes() {UIPlatforms.ObjectTypes.Analog, UIPlatforms.ObjectTypes.Binary, UIPlatforms.ObjectTypes.MultiState}
             End Select
             For Each objectType As ObjectTypes In objectTypes
                 viewer.AddContextMenuObjectCommandItem(command.ToString() & objectType.ToString(), displayName, 10, True, True, New ResourceViewGridActionCallBack(AddressOf OnApplyObjectCommandOnViewer), New ResourceViewGridActionQueryCallBack(AddressOf OnQueryObjectCommandOnViewer), command, objectType)
@@ -108,7 +108,7 @@ Namespace UIPlatforms.Common
             ' The per-command group is registered for any selection; the set-value action below
             ' also covers internal variables.
             CreateObjectCommands(groupname, GetType(IEnumerable))
-            Dim setvalueaction As ShapeActionInfo = New ObjectResourceActionInfo(ObjectCommand.SetValue, ObjectTypes.ObjectValueType, Nothing, New ObjectActionCallback(AddressOf OnInternalVariableSetValues), String.Empty, 600, New ObjectActionQueryCallback(AddressOf OnQueryInternalVariableSetValues))
+            Dim setvalueaction As ShapeActionInfo = New ObjectResourceActionInfo(ObjectCommand.SetValue, UIPlatforms.ObjectTypes.ObjectValueType, Nothing, New ObjectActionCallback(AddressOf OnInternalVariableSetValues), String.Empty, 600, New ObjectActionQueryCallback(AddressOf OnQueryInternalVariableSetValues))
             RegisterObjectAction(New System.Type() {GetType(IEnumerable), GetType(InternalVariable)}, setvalueaction)
             'Create the group action that holds the module object commands
             Dim parentmodulecommand As ObjectActionInfo = New ShapeActionInfo(groupname, Nothing, Nothing, String.Empty, 400, Nothing)
@@ -149,9 +149,9 @@ Namespace UIPlatforms.Common
                 Dim objectTypes As ObjectTypes()
                 Select Case command
                     Case ObjectCommand.Auto, ObjectCommand.EmergencyAuto
-                        objectTypes = New ObjectTypes() {ObjectTypes.ObjectValueType}
+                        objectTypes = New ObjectTypes() {UIPlatforms.ObjectTypes.ObjectValueType}
                     Case Else
-                        objectTypes = New ObjectTypes() {ObjectTypes.Analog, ObjectTypes.Binary, ObjectTypes.MultiState}
+                        objectTypes = New ObjectTypes() {UIPlatforms.ObjectTypes.Analog, UIPlatforms.ObjectTypes.Binary, UIPlatforms.ObjectTypes.MultiState}
                 End Select
                 For Each objectType As ObjectTypes In objectTypes
                     parentmodulecommand.SubActions.Add(New ObjectResourceActionInfo(command, objectType, Nothing, New ObjectActionCallback(AddressOf OnApplyObjectCommandOnShapes), String.Empty, 400, New ObjectActionQueryCallback(AddressOf OnQueryObjectCommandOnShapes)))
@@ -159,7 +159,7 @@ Namespace UIPlatforms.Common
             Next
 
             'assign priority array
-            parentmodulecommand.SubActions.Add(New ObjectResourceActionInfo(ObjectCommand.ConfigurePriorityArray, ObjectTypes.ObjectValueType, Nothing, _
+            parentmodulecommand.SubActions.Add(New ObjectResourceActionInfo(ObjectCommand.ConfigurePriorityArray, UIPlatforms.ObjectTypes.ObjectValueType, Nothing, _
             New ObjectActionCallback(AddressOf OnConfigureObjectResourcePriorityArray), String.Empty, 300, _
             New ObjectActionQueryCallback(AddressOf OnQueryObjectResourcePriorityArray)) With {.BeginGroup = True})
             Return parentmodulecommand
@@ -247,7 +247,7 @@ Namespace UIPlatforms.Common
                     Return (TryCast(action, ContextMenuToolObjectCommandActionInfo)).ObjectType
                 ' Actions of other kinds count as applying to any object value type.
                 Case Else
-                    Return ObjectTypes.ObjectValueType
+                    Return UIPlatforms.ObjectTypes.ObjectValueType
             End Select
         End Function
 
@@ -292,19 +292,19 @@ Namespace UIPlatforms.Common
             ' Every resource must pass; an ObjectTypes value not listed below fails at once.
             For Each resource As AdvancedConfigurableResource In resourcesinfo.Resources
                 Select Case value
-                    Case ObjectTypes.Analog
+                    Case UIPlatforms.ObjectTypes.Analog
                         If Not IsAnalogObjectType(resource) Then
                             Return False
                         End If
-                    Case ObjectTypes.Binary
+                    Case UIPlatforms.ObjectTypes.Binary
                         If Not IsBinaryObjectType(resource) Then
                             Return False
                         End If
-                    Case ObjectTypes.MultiState
+                    Case UIPlatforms.ObjectTypes.MultiState
                         If Not IsMultiStateObjectType(resource) Then
                             Return False
                         End If
-                    Case ObjectTypes.ObjectValueType
+                    Case UIPlatforms.ObjectTypes.ObjectValueType
                         If Not IsObjectValueType(resource) Then
                             Return False
                         End If
@@ -424,8 +424,8 @@ Namespace UIPlatforms.Common
         End Function
 
         Protected Function TryGetAssocietedEnumItem(ByVal value As ModuleObjectCommandGroup, ByRef item As Object) As Boolean
-            Dim atts As Configuration.SmartProperties.GroupEnumItemAttribute() = _
-                DirectCast(System.Attribute.GetCustomAttributes(GetType(ModuleObjectCommandGroup).GetField(value.ToString()), GetType(Configuration.SmartProperties.GroupEnumItemAttribute)), Configuration.SmartProperties.GroupEnumItemAttribute())
+            Dim atts As UIPlatforms.GroupEnumItemAttribute() = _
+                DirectCast(System.Attribute.GetCustomAttributes(GetType(ModuleObjectCommandGroup).GetField(value.ToString()), GetType(UIPlatforms.GroupEnumItemAttribute)), UIPlatforms.GroupEnumItemAttribute())
             If atts.Length > 0 Then
                 ' item is only assigned when the attribute exists; on False it keeps what the
                 ' caller passed.
@@ -464,7 +464,7 @@ Namespace UIPlatforms.Common
             ' Nothing on a Single is 0; the value only matters once GetData returns True.
             Dim umlValue As Single = Nothing
             Dim data As Byte()
-            If InputDialog.GetData(Of Single)("Enter Value", "Value:", umlValue, resource.Value.Value, True) Then
+            If Braretix.Win.Forms.InputDialog.GetData(Of Single)("Enter Value", "Value:", umlValue, resource.Value.Value, True) Then
                 ' Converted once, so every selected variable receives the same bytes and the same
                 ' value.
                 data = BinaryConverter.GetBytes(umlValue)

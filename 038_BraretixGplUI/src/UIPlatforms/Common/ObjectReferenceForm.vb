@@ -138,7 +138,7 @@ Public Class ObjectReferenceForm
 
         ' The graphics object is only used to measure the caption. The button height is added for
         ' the check glyph, so a 90 px caption with 23 px buttons gives a 113 px wide box.
-        Using graph As Graphics = Me.CreateGraphics()
+        Using graph As System.Drawing.Graphics = Me.CreateGraphics()
             Me.m_SelectionCheckBox = New CheckBox
             Me.m_SelectionCheckBox.Text = "Select All/None"
             Me.m_SelectionCheckBox.Location = New Point(Me.ButtonAdd.Location.X, Me.ButtonOk.Location.Y)
@@ -305,10 +305,10 @@ Public Class ObjectReferenceForm
         ' SelectedReferenceables.
         Dim query As New ReferenceAnalysisQuery()
         query.Options = New ReferenceAnalysisOptions()
-        query.Options.Scope = ReferenceAnalysisScope.Projectwide
+        query.Options.Scope = ReferenceAnalysisScope.Global
         ' An item counts as used if it is reached anywhere in the project by a direct reference,
         ' an alias or a child reference.
-        query.Options.Criterias = ReferenceAnalysisCriterias.DirectReferences + ReferenceAnalysisCriterias.Aliases + ReferenceAnalysisCriterias.ChildReferences
+        query.Options.Criterias = ReferenceAnalysisCriterias.All
         query.Referenceables = Me.m_ObjectReferenceAnalyzer.SelectedReferenceables
         Me.m_AnalyzeOutput = Me.m_ObjectReferenceAnalyzer.Analyze(query)
 
@@ -323,7 +323,7 @@ Public Class ObjectReferenceForm
 
         ' Only user-defined items are listed, and each Add raises Inserted, which adds the tree
         ' node.
-        For Each referenceable As ReferenceableInfo In ReferenceAnalysisResultHelper.GetUnreferenced(Me.m_AnalyzeOutput, ReferenceType.UserDefined, Me.m_ObjectReferenceAnalyzer.SelectedReferenceables)
+        For Each referenceable As ReferenceableInfo In ReferenceAnalysisResultHelper.GetUnreferenced(Me.m_AnalyzeOutput, ReferenceType.Explicit, Me.m_ObjectReferenceAnalyzer.SelectedReferenceables)
             Me.SelectableReferenceables.Add(referenceable)
         Next
 
@@ -390,8 +390,8 @@ Public Class ObjectReferenceForm
 
         ' Both lists are built from the same selection, so the objects and the places that may use
         ' them line up in a single sentence.
-        Dim referenceables As String = Me.GetReferenceInfoDescriptionString(selecteditems, ReferenceType.Guid, AddressOf GetReferenceableDescription)
-        Dim referenceTypes As String = Me.GetReferenceInfoDescriptionString(selecteditems, ReferenceType.Guid, AddressOf GetReferenceTypeDescription)
+        Dim referenceables As String = Me.GetReferenceInfoDescriptionString(selecteditems, ReferenceType.All, AddressOf GetReferenceableDescription)
+        Dim referenceTypes As String = Me.GetReferenceInfoDescriptionString(selecteditems, ReferenceType.All, AddressOf GetReferenceTypeDescription)
 
         ' create ConfirmMessage
         ' display message only if there are text to display

@@ -373,7 +373,7 @@ Namespace UIPlatforms.Common
                                     ByVal isListOfValuesExcluded As Boolean,
                                     ByRef result As Integer) As Boolean
       If (Not isListOfValuesExcluded) Then
-        Using dialog As New Braretix.Win.Forms.InputDialog
+        Using dialog As New InputDialog
 
           dialog.Text = title
           dialog.lblInput.Text = inputName
@@ -574,7 +574,7 @@ Namespace UIPlatforms.Common
     ''' </summary>
     Private Sub Remove(ByVal referenceable As IndexItem)
       If (InvokeRequired) Then
-        BeginInvoke(New f(Of Object)(Sub(d)
+        BeginInvoke(New Action(Of Object)(Sub(d)
                                        Remove(CType(d, IndexItem))
                                      End Sub), referenceable)
       Else
@@ -584,7 +584,7 @@ Namespace UIPlatforms.Common
 
     Private Sub Add(ByVal item As IndexItem)
       If (InvokeRequired) Then
-        BeginInvoke(New f(Of Object)(Sub(d)
+        BeginInvoke(New Action(Of Object)(Sub(d)
                                        Add(CType(d, IndexItem))
                                      End Sub), item)
       Else

@@ -31,6 +31,7 @@ Namespace UIPlatforms.ResourceViewers
         Private m_ResourcePropertyNamesNetworkUpdate As New List(Of String)
         Private m_WrapperCache As New Dictionary(Of ResourceUsageInfo, ResourceWrapper)
         Private m_MenuItems As New List(Of ToolBase)
+        Private m_ToolActions As New Dictionary(Of String, ContextMenuToolActionInfo)
         Private WithEvents m_ToolbarsManager As New UltraToolbarsManager
         Private m_ContextMenu As New PopupMenuTool(ContextMenuKey)
 #End Region 'Fields
@@ -139,6 +140,9 @@ Namespace UIPlatforms.ResourceViewers
             GetContextMenuItem(FindReferencesToolKey).SharedProps.Visible = SelectedRows.Count > 0
             Dim favoriteTool As ToolBase = GetContextMenuItem(FavoriteToolKey)
             If favoriteTool IsNot Nothing Then favoriteTool.SharedProps.Visible = SelectedRows.Count > 0
+            For Each action In m_ToolActions.Values
+                action.Tool.SharedProps.Visible = (action.MultiApplicable OrElse SelectedRows.Count = 1) AndAlso action.QueryCallback(action, SelectedResourceWrappers.ToArray())
+            Next
         End Sub
 
         Protected Overridable Sub OnContextMenuToolClicked(ByVal tool As ToolBase)
@@ -148,6 +152,11 @@ Namespace UIPlatforms.ResourceViewers
                 Case FavoriteToolKey
                     AddSelectedResourcesToFavorites()
             End Select
+            Dim action As ContextMenuToolActionInfo = Nothing
+            If m_ToolActions.TryGetValue(tool.Key, action) Then
+                action.Callback(action, SelectedResourceWrappers.ToArray())
+                If action.AutoRefresh Then RefreshSelectedResources()
+            End If
         End Sub
 
         Protected Overridable Sub InternalResourceAdded(ByVal resource As ResourceUsageInfo)
@@ -497,6 +506,20 @@ Namespace UIPlatforms.ResourceViewers
 #Region "Context menu"
         Public Sub AddContextMenuItem(ByVal tool As ToolBase)
             m_MenuItems.Add(tool)
+            m_ToolbarsManager.Tools.Add(tool)
+        End Sub
+
+        ''' <summary>
+        ''' Adds an item applying an object command to the selected resources of one object type, at
+        ''' the given place in the menu. It shows when its query callback accepts the selection (one
+        ''' row unless multiApplicable); a click runs its callback.
+        ''' </summary>
+        Public Sub AddContextMenuObjectCommandItem(ByVal key As String, ByVal caption As String, ByVal position As Integer, ByVal autoRefresh As Boolean, ByVal multiApplicable As Boolean, ByVal callback As ResourceViewGridActionCallBack, ByVal queryCallback As ResourceViewGridActionQueryCallBack, ByVal command As ObjectCommand, ByVal objectType As ObjectTypes)
+            If GetContextMenuItem(key) IsNot Nothing Then Return
+            Dim tool As New ButtonTool(key)
+            tool.SharedProps.Caption = caption
+            m_ToolActions(key) = New ContextMenuToolObjectCommandActionInfo(tool, callback, queryCallback, autoRefresh, multiApplicable, command, objectType)
+            m_MenuItems.Insert(Math.Min(position, m_MenuItems.Count), tool)
             m_ToolbarsManager.Tools.Add(tool)
         End Sub
 

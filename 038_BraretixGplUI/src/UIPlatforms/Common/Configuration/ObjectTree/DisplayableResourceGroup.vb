@@ -83,7 +83,7 @@ Namespace UIPlatforms.Common.Configuration.ObjectTree
             Me.Actions.Add(New DisplayableObjectAction(AddMultipleActionName, AddMultipleActionText, GplApplication.GetApplicationImage("AddMultiple"), AddressOf OnAddMultipleResources, Function(action As DisplayableObjectAction, obj As IDisplayableObject) SupportsAddMultiple) With {.Shortcut = Shortcut.ShiftIns})
          End If
          ' Renumber is offered when either instance flag is set.
-         If (resourceMode And (ResourceMode.SingleInstance Or ResourceMode.MultipleInstances)) > ResourceMode.None Then
+         If (resourceMode And (ResourceMode.SingleResource Or ResourceMode.MultipleResources)) > ResourceMode.None Then
             Me.Actions.Add(New DisplayableObjectAction("Renumber", "Renumber...", GplApplication.GetApplicationImage("Renumber"), AddressOf OnRenumber, AddressOf OnQueryRenumber))
          End If
       End Sub

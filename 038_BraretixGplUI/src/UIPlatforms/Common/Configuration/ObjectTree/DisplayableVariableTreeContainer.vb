@@ -21,6 +21,17 @@ Public Class DisplayableVariableTreeContainer
     Inherits DisplayableTreeNodeContainer(Of IVariableComponent)
     Implements IDisplayableObjectSortComparisonProvider
 
+    Private m_Image As Image
+
+    ''' <summary>
+    ''' The image the container sets from its variable component.
+    ''' </summary>
+    Public Overrides ReadOnly Property Image As Image
+        Get
+            Return m_Image
+        End Get
+    End Property
+
     ''' <summary>
     ''' Concrete type created by Add Live. It is passed on to every child node.
     ''' </summary>
@@ -79,9 +90,9 @@ Public Class DisplayableVariableTreeContainer
         ' Containers that are not variable components, such as the manager root, fall back to the
         ' folder image.
         If TypeOf TreeNodeContainer Is IVariableComponent Then
-            Image = DisplayableVariableTreeContainer.GetVariableComponentImage(DirectCast(TreeNodeContainer, IVariableComponent))
+            m_Image = DisplayableVariableTreeContainer.GetVariableComponentImage(DirectCast(TreeNodeContainer, IVariableComponent))
         Else
-            Image = ResourceImageManager.GetResourceImage("Folder")
+            m_Image = ResourceImageManager.GetResourceImage("Folder")
         End If
     End Sub
 
@@ -145,7 +156,7 @@ Public Class DisplayableVariableTreeContainer
         ' Only a change of BindingEnabled on a group swaps the icon between the bindable-group
         ' image and the plain folder.
         If TypeOf TreeNodeContainer Is VariableGroup AndAlso e.Property Is DirectCast(TreeNodeContainer, VariableGroup).BindingEnabled Then
-            Image = DisplayableVariableTreeContainer.GetVariableComponentImage(DirectCast(TreeNodeContainer, VariableGroup))
+            m_Image = DisplayableVariableTreeContainer.GetVariableComponentImage(DirectCast(TreeNodeContainer, VariableGroup))
         End If
 
         MyBase.OnObjectPropertyChanged(sender, e)
@@ -162,7 +173,7 @@ Public Class DisplayableVariableTreeContainer
                     continueAction = MessageBox.Show(String.Format("The variable group ""{0}"" contains variables with outgoing bindings.{1}Deleting this group will also remove the bindings between these variables and the resources properties using them.{1}{1}Do you want to continue?", DirectCast(TreeNodeContainer, VariableGroup).Name.Value, Environment.NewLine), ApplicationInformation.ApplicationName, MessageBoxButtons.YesNo, MessageBoxIcon.Question)
                 End If
             ElseIf TypeOf TreeNodeContainer Is Variable Then
-                If DirectCast(TreeNodeContainer, Variable).HasOutgoingBindings Then
+                If DirectCast(TreeNodeContainer, Variable).IsBound Then
                     continueAction = MessageBox.Show(String.Format("The variable ""{0}"" contains outgoing bindings.{1}Deleting this variable will also remove the bindings between this variable and the resources properties using it.{1}{1}Do you want to continue?", DirectCast(TreeNodeContainer, Variable).Name.Value, Environment.NewLine), ApplicationInformation.ApplicationName, MessageBoxButtons.YesNo, MessageBoxIcon.Question)
                 End If
             End If
@@ -188,7 +199,7 @@ Public Class DisplayableVariableTreeContainer
 
         ' While a batch update runs, or in explicit sort mode, every pair compares as equal, so
         ' the comparer imposes no order. This spares a re-sort after each item in a bulk import.
-        If Me.TreeManager.InBatchUpdate OrElse sortMode = DisplayableResourceSortMode.Explicit Then
+        If Me.TreeManager.InBatchUpdate OrElse sortMode = DisplayableResourceSortMode.None Then
             Return 0
         End If
 
