@@ -88,6 +88,17 @@ Public Class PropertyContainerDynamicUI
         RaiseEvent UIBuilt(Me, EventArgs.Empty)
     End Sub
 
+    ''' <summary>
+    ''' Queues BuildUI on the control's thread and returns at once (at once when the control has no handle yet).
+    ''' </summary>
+    Public Sub BuildUIAsync()
+        If IsHandleCreated Then
+            BeginInvoke(New Action(AddressOf BuildUI))
+        Else
+            BuildUI()
+        End If
+    End Sub
+
     Protected Overridable Sub ISupportsValidation_Validate() Implements ISupportsValidation.Validate
         ' Any control still in error fails validation with a generic exception. Callers get no
         ' detail about which field failed.

@@ -12,6 +12,17 @@ Namespace Controls
       m_Control = control
     End Sub
 
+    ''' <summary>
+    ''' True while a resume is queued and has not run yet.
+    ''' </summary>
+    Public ReadOnly Property IsResumeQueuing As Boolean
+      Get
+        SyncLock m_AsyncLock
+          Return m_QueuedResumeTask IsNot Nothing
+        End SyncLock
+      End Get
+    End Property
+
     Public Sub SuspendLayout()
       SyncLock m_AsyncLock
 

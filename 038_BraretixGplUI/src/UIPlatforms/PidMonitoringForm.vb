@@ -107,7 +107,7 @@ Namespace UIPlatforms
         Protected Overrides Sub PreInitialization()
             TrendLogManager.GroupName = "Pid"
             TrendLogManager.SeriesAxisColorSynchronized = True
-            Icon = TrendLogManager.GetIcon(ActionIcon.PidLoop)
+            Icon = TrendLogManager.GetIcon(ActionIcon.PidLogo)
             Text = String.Format("Pid Loop [ {0} ]", GetDisplayName())
             UltraStatusBar1.Panels("Message").Text = ""
         End Sub

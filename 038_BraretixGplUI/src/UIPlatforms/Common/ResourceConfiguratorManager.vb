@@ -334,7 +334,7 @@ Namespace UIPlatforms.Common
         Public Shared Sub CreateBooleanPropertyEditor(prop As LightAndSunblindPropertyInfo, parentControl As Control)
             Dim editor As New Braretix.Network.Win.BooleanPropertyEditor()
             editor.Margin = New Padding(2)
-            editor.EditingStyle = BooleanEditingStyle.Default
+            editor.EditingStyle = BooleanEditingStyle.CheckBox
             editor.DisplayMode = DirectCast(prop.DisplayMode, PropertyEditorDisplayMode)
             editor.PropertyName = prop.Name & ":"
             If prop.NameSize > -1 Then

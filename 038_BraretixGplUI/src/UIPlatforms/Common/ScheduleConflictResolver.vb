@@ -31,8 +31,8 @@ Public Class ScheduleConflictResolver
         ' OnPanelMouseUp casts the Tag of the clicked panel to ScheduleObjectSource, so each
         ' hooked panel needs its source set here. The project panel means Internal and the
         ' database panel means External.
-        upnlProject.Tag = ScheduleObjectSource.Internal
-        upnlDatabase.Tag = ScheduleObjectSource.External
+        upnlProject.Tag = ScheduleObjectSource.Project
+        upnlDatabase.Tag = ScheduleObjectSource.Database
 
         ' Hooking is recursive, so hovering or clicking a child label or picture also drives the
         ' panel. Dispose unhooks these same two panels.
@@ -243,7 +243,7 @@ Public Class ScheduleConflictResolver
 
         ' The wording depends on the project file's type. Every type other than DailySchedule is
         ' worded as a calendar.
-        If conflict.ProjectFile.ObjectType = ScheduleObjectType.DailySchedule Then
+        If conflict.ProjectFile.ObjectType = ScheduleObjectType.Schedule Then
             ' ObjectIndex is shown one-based, so index 0 reads as "schedule 1".
             lblTitle.Text = "The schedule " & conflict.DatabaseFile.ObjectIndex + 1 & " in the project is not the same as the one that is stored in the database."
             lblQuestion.Text = "Select the schedule you want to use"

@@ -141,7 +141,7 @@ Namespace UIPlatforms.ResourceViewers
             Dim favoriteTool As ToolBase = GetContextMenuItem(FavoriteToolKey)
             If favoriteTool IsNot Nothing Then favoriteTool.SharedProps.Visible = SelectedRows.Count > 0
             For Each action In m_ToolActions.Values
-                action.Tool.SharedProps.Visible = (action.MultiApplicable OrElse SelectedRows.Count = 1) AndAlso action.QueryCallback(action, SelectedResourceWrappers.ToArray())
+                action.Tool.SharedProps.Visible = (action.MultiApplicable OrElse SelectedRows.Count = 1) AndAlso action.QueryCallback.Invoke(action, SelectedResourceWrappers.ToArray())
             Next
         End Sub
 
@@ -154,7 +154,7 @@ Namespace UIPlatforms.ResourceViewers
             End Select
             Dim action As ContextMenuToolActionInfo = Nothing
             If m_ToolActions.TryGetValue(tool.Key, action) Then
-                action.Callback(action, SelectedResourceWrappers.ToArray())
+                action.Callback.Invoke(action, SelectedResourceWrappers.ToArray())
                 If action.AutoRefresh Then RefreshSelectedResources()
             End If
         End Sub

@@ -103,7 +103,7 @@ Namespace UIPlatforms.Common.Configuration
         Private Sub OnNewUnitSelected(ByVal sender As Object, ByVal e As Infragistics.Win.UltraWinTree.SelectEventArgs)
             ' Only the first selected node is recorded. TryCast gives Nothing when its Tag is not
             ' a Unit.
-            RecentUnitManager.AddToRecentUnitList(TryCast(DirectCast(e.NewSelections(0), SubObjectBase).Tag, Unit))
+            RecentUnitManager.AddToRecentUnitList(TryCast(DirectCast(e.NewSelections(0), Infragistics.Win.UltraWinTree.UltraTreeNode).Tag, Unit))
         End Sub
 
         Private Sub OnUltraButtonMouseDown(sender As Object, e As MouseEventArgs)

@@ -151,7 +151,7 @@ Namespace UIPlatforms.Common.ViewModel
 			Dim ret As New List(Of ResourceWrapper)()
 			Dim wrapper As ResourceWrapper
 
-			For Each item In Me.SupportedResourceTypes
+			For Each item As Type In Me.SupportedResourceTypes
 				If CanLoadInView(item) Then
 					' The second argument is True only in All view mode. Null wrappers are
 					' skipped.
