@@ -53,6 +53,15 @@ Namespace Configuration
 
         #Region "Public methods"
 
+        ''' <summary>
+        ''' The element at the given index.
+        ''' </summary>
+        Default Public ReadOnly Property Item(ByVal index As Integer) As T
+            Get
+                Return CType(Me.Elements(index), T)
+            End Get
+        End Property
+
         Public Function CreateEmptyElement() As T
             Return Me.CreateEmptyElement("Empty")
         End Function

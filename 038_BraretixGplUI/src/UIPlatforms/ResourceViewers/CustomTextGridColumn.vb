@@ -20,6 +20,13 @@ Namespace UIPlatforms.ResourceViewers
         End Sub
 
         ''' <summary>
+        ''' constructor of a read-only column
+        ''' </summary>
+        Public Sub New(name As String, grid As ResourceViewGrid, text As String, getValueCallback As GridColumnGetValueCallback)
+            Me.New(name, grid, text, getValueCallback, Nothing)
+        End Sub
+
+        ''' <summary>
         ''' constructor
         ''' </summary>
         Public Sub New(name As String, grid As ResourceViewGrid, text As String, getValueCallback As GridColumnGetValueCallback, setValueCallback As GridColumnSetValueCallback)

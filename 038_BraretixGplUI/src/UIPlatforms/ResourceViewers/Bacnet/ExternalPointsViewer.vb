@@ -52,8 +52,8 @@ Namespace UIPlatforms.ResourceViewers.Bacnet
             ResourceGridColumns.Add(New TextDataBoundGridColumn("Data Type", Me, "DataType/Value"))
             ResourceGridColumns.Add(New TextDataBoundGridColumn("Default Value", Me, "DefaultValue/Value"))
 
-            ResourceGridColumns.Add(New Gpl.UI.CustomTextGridColumn("Time Interval", Me,
-                                        New Gpl.UI.GridColumnGetValueCallback(AddressOf OnGetTimeIntervalValue),
+            ResourceGridColumns.Add(New CustomTextGridColumn("Time Interval", Me,
+                                        New GridColumnGetValueCallback(AddressOf OnGetTimeIntervalValue),
                                         Nothing))
 
             ' Bound to the wrapper's Value rather than a resource property, and filled in

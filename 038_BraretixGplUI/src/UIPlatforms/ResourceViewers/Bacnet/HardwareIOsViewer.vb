@@ -34,7 +34,7 @@ Namespace UIPlatforms.ResourceViewers.Bacnet
       'Add the source to the viewer
       ResourceGridColumns.Add(New TextDataBoundGridColumn("Source", Me, "GetSourceNameToDisplay()", "Source"))
       ' SortResourceGridColumn sorts by Columns(1), so this column must stay second.
-      ResourceGridColumns.Add(New HardwareIONumberGridColumn("Number", Me, "Number"))
+      ResourceGridColumns.Add(New ShortStack.HardwareIONumberGridColumn("Number", Me, "Number"))
       ResourceGridColumns.Add(New CustomTextGridColumn("Name", Me, "Name", AddressOf OnGetHardwareIOName, AddressOf OnSetHardwareIOName))
       ResourceGridColumns.Add(New CustomTextGridColumn("Type", Me, "Type", AddressOf OnGetHardwareIOType, Nothing))
       ResourceGridColumns.Add(New DescriptionGridColumn("Description", Me, "Description"))
@@ -84,7 +84,7 @@ Namespace UIPlatforms.ResourceViewers.Bacnet
       Dim name As String = resourceWrapper.Name
       ' Floating outputs are labelled with their pair's name first. For example, pair "Valve1" and
       ' output "DO3" display as "Valve1/DO3".
-      If TypeOf resourceWrapper.Resource Is BacnetHardwareOutputResource AndAlso DirectCast(resourceWrapper.Resource, BacnetHardwareOutputResource).SignalType.Value = OutputSignalType.Capacity_Floating_Output Then
+      If TypeOf resourceWrapper.Resource Is BacnetHardwareOutputResource AndAlso DirectCast(resourceWrapper.Resource, BacnetHardwareOutputResource).SignalType.Value = OutputSignalType.Floating Then
         Dim relations As List(Of ResourceRelationship) = resourceWrapper.Resource.GetRelationsAsTarget()
         If (relations.Count > 0) Then
           name = DirectCast(DirectCast(relations(0).FromResource, BacnetFloatingOutputResource), ResourceUsageInfo).Name + "/" + name
@@ -97,7 +97,7 @@ Namespace UIPlatforms.ResourceViewers.Bacnet
       ' A floating output's name is also kept on the matching temporary output of its pair, both
       ' ObjectName and Name, and saved there. The match is by index against CloseOutput and then
       ' OpenOutput. If neither matches, only the wrapper name below changes.
-      If TypeOf resourceWrapper.Resource Is BacnetHardwareOutputResource AndAlso DirectCast(resourceWrapper.Resource, BacnetHardwareOutputResource).SignalType.Value = OutputSignalType.Capacity_Floating_Output Then
+      If TypeOf resourceWrapper.Resource Is BacnetHardwareOutputResource AndAlso DirectCast(resourceWrapper.Resource, BacnetHardwareOutputResource).SignalType.Value = OutputSignalType.Floating Then
         ' The first relation where this output is the target is taken as its floating pair.
         ' OnGetHardwareIOName reads relations(0) the same way.
         Dim floatingObject As BacnetFloatingOutputResource = DirectCast(resourceWrapper.Resource.GetRelationsAsTarget()(0).FromResource, BacnetFloatingOutputResource)
@@ -125,7 +125,7 @@ Namespace UIPlatforms.ResourceViewers.Bacnet
         ' A floating output gets an " / Open" or " / Close" suffix. Any index other than the
         ' pair's OpenOutput is labelled Close. Without a floating resource, only the plain signal
         ' type description is returned.
-        If type = OutputSignalType.Capacity_Floating_Output Then
+        If type = OutputSignalType.Floating Then
           Dim floating As BacnetFloatingOutputResource = DirectCast(resourceWrapper.Resource, BacnetHardwareOutputResource).GetFloatingResource()
           If floating IsNot Nothing Then
             If (resourceWrapper.Resource.Index = floating.OpenOutput.Value) Then
@@ -148,12 +148,12 @@ Namespace UIPlatforms.ResourceViewers.Bacnet
 
       If TypeOf resourceWrapper.Resource Is BacnetHardwareOutputResource Then
         Dim output As BacnetHardwareOutputResource = DirectCast(resourceWrapper.Resource, BacnetHardwareOutputResource)
-        If Not output.SignalType.Value = OutputSignalType.Not_Configured Then
+        If Not output.SignalType.Value = OutputSignalType.Unassigned Then
           defaultValue = CSng(DirectCast(output.Default, ScalarProperty).Value)
         End If
       ElseIf TypeOf resourceWrapper.Resource Is BacnetHardwareInputResource Then
         Dim input As BacnetHardwareInputResource = DirectCast(resourceWrapper.Resource, BacnetHardwareInputResource)
-        If Not input.SignalInterpretation.Value = InputSignalInterpretation.Not_Configured Then
+        If Not input.SignalInterpretation.Value = InputSignalInterpretation.Disconnected Then
           defaultValue = CSng(DirectCast(input.Default, ScalarProperty).Value)
         End If
       Else
@@ -185,7 +185,7 @@ Namespace UIPlatforms.ResourceViewers.Bacnet
 
         ' Each call reads Present_Value from the device as a Single, once per cell. Any failure,
         ' including the conversion, is returned as the cell text instead of being raised.
-        Dim value As Single = CSng(MyBase.Application.DevicePlatform.Device.GetService(Of Network.Data.Bacnet.Services.IBacnetService)().ReadObjectProperty(objectIdentifier, PropertyIdentifier.Present_Value, GetType(Single)))
+        Dim value As Single = CSng(MyBase.Application.DevicePlatform.Device.GetService(Of Network.Data.Bacnet.Services.IBacnetService)().ReadObjectProperty(objectIdentifier, PropertyIdentifier.PresentValue, GetType(Single)))
         Dim inputScalarResource As BacnetObjectResource = DirectCast(resourceWrapper.Resource, BacnetObjectResource)
 
         If inputScalarResource.ResourceFormat IsNot Nothing Then
@@ -223,7 +223,7 @@ Namespace UIPlatforms.ResourceViewers.Bacnet
           ' Only the first selected row decides visibility. Delete is offered only when that row
           ' is a hardware output configured as Capacity_Floating_Output.
           If MyBase.SelectedRows.Count > 0 AndAlso MyBase.SelectedResourceWrappers(0).ResourceType Is GetType(BacnetHardwareOutputResource) Then
-            Return DirectCast(MyBase.SelectedResourceWrappers(0).Resource, BacnetHardwareOutputResource).SignalType.Value = OutputSignalType.Capacity_Floating_Output
+            Return DirectCast(MyBase.SelectedResourceWrappers(0).Resource, BacnetHardwareOutputResource).SignalType.Value = OutputSignalType.Floating
           Else
             Return False
           End If

@@ -62,7 +62,7 @@ Namespace UIPlatforms.ResourceViewers.Bacnet
 
         ' All three object types are read as a Single. Read or conversion errors become the cell
         ' text.
-        Dim value As Single = CSng(MyBase.Application.DevicePlatform.Device.GetService(Of Network.Data.Bacnet.Services.IBacnetService)().ReadObjectProperty(objectIdentifier, PropertyIdentifier.Present_Value, GetType(Single)))
+        Dim value As Single = CSng(MyBase.Application.DevicePlatform.Device.GetService(Of Network.Data.Bacnet.Services.IBacnetService)().ReadObjectProperty(objectIdentifier, PropertyIdentifier.PresentValue, GetType(Single)))
         Dim inputScalarResource As BacnetObjectResource = DirectCast(resourceWrapper.Resource, BacnetObjectResource)
 
         If inputScalarResource.ResourceFormat IsNot Nothing Then
@@ -87,11 +87,11 @@ Namespace UIPlatforms.ResourceViewers.Bacnet
       Dim objectType As ObjectType
       Select Case True
         Case resourceWrapper.ResourceType Is GetType(BacnetAnalogValueResource)
-          objectType = ObjectType.Analog_Value
+          objectType = ObjectType.AnalogValue
         Case resourceWrapper.ResourceType Is GetType(BacnetBinaryValueResource)
-          objectType = ObjectType.Binary_Value
+          objectType = ObjectType.BinaryValue
         Case resourceWrapper.ResourceType Is GetType(BacnetMultiStateValueResource)
-          objectType = ObjectType.MultiState_Value
+          objectType = ObjectType.MultiStateValue
       End Select
 
       Try
@@ -103,19 +103,19 @@ Namespace UIPlatforms.ResourceViewers.Bacnet
         ' "null" in any case, with surrounding whitespace, writes Nothing instead of a number.
         If CStr(value).Trim().ToLower() = "null" Then
           propertyValue = Nothing
-        ElseIf objectType = ObjectType.Analog_Value Then
+        ElseIf objectType = ObjectType.AnalogValue Then
           propertyValue = CSng(propertyValue)
-        ElseIf objectType = ObjectType.Binary_Value Then
+        ElseIf objectType = ObjectType.BinaryValue Then
           ' Any nonzero number becomes True and then 1. For example, "2.5" writes 1 and "0" writes
           ' 0.
           propertyValue = CType(Convert.ToUInt16(Convert.ToBoolean(propertyValue)), Network.Data.Bacnet.BinaryPV)
-        ElseIf objectType = ObjectType.MultiState_Value Then
+        ElseIf objectType = ObjectType.MultiStateValue Then
           ' CUInt rounds half to even, so "2.5" writes 2 and "3.5" writes 4. A negative number
           ' overflows and ends in the error dialog below.
           propertyValue = CUInt(propertyValue)
         End If
 
-        Application.DevicePlatform.Device.GetService(Of Network.Data.Bacnet.Services.IBacnetService)().WriteObjectProperty(id, PropertyIdentifier.Present_Value, propertyValue, 5, -1, -1)
+        Application.DevicePlatform.Device.GetService(Of Network.Data.Bacnet.Services.IBacnetService)().WriteObjectProperty(id, PropertyIdentifier.PresentValue, propertyValue, 5, -1, -1)
 
       Catch ex As Exception
         ' Write errors appear in a dialog. The cell itself is not changed by this method.

@@ -70,7 +70,7 @@ Namespace UIPlatforms.ResourceViewers.Bacnet
             If Not application.DevicePlatform.DeviceIsOnline Then Return "Device is offline"
             Try
                 Dim objectIdentifier As ObjectIdentifier = ModuleResource.GetObjectIdentifier(Me.ModuleObjectType)
-                Dim value As Single = CSng(application.DevicePlatform.Device.GetService(Of Network.Data.Bacnet.Services.IBacnetService)().ReadObjectProperty(objectIdentifier, PropertyIdentifier.Present_Value, GetType(Single)))
+                Dim value As Single = CSng(application.DevicePlatform.Device.GetService(Of Network.Data.Bacnet.Services.IBacnetService)().ReadObjectProperty(objectIdentifier, PropertyIdentifier.PresentValue, GetType(Single)))
                 Return GetObjectFormat().GetFormattedText(value, application.ProjectManager.Project)
             Catch ex As Exception
                 Return ex.Message

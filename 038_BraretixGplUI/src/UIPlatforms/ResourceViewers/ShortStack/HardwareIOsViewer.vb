@@ -137,7 +137,7 @@ Public Class HardwareIOsViewer
 	Private Function OnGetHardwareIOName(resourceWrapper As ResourceWrapper) As Object
 		Dim name As String = resourceWrapper.Name
 		If TypeOf resourceWrapper.Resource Is ShortStackHardwareOutputResource Then
-			If CType(resourceWrapper.Resource, ShortStackHardwareOutputResource).SignalType.Value = OutputSignalType.BinaryFloating Then
+			If CType(resourceWrapper.Resource, ShortStackHardwareOutputResource).SignalType.Value = OutputSignalType.Floating Then
 				Dim relations As List(Of ResourceRelationship) = resourceWrapper.Resource.GetRelationsAsTarget()
 				
 				If relations.Count > 0 Then
@@ -150,7 +150,7 @@ Public Class HardwareIOsViewer
 
 	Private Sub OnSetHardwareIOName(resourceWrapper As ResourceWrapper, value As Object)
 		If TypeOf resourceWrapper.Resource Is ShortStackHardwareOutputResource Then
-			If CType(resourceWrapper.Resource, ShortStackHardwareOutputResource).SignalType.Value = OutputSignalType.BinaryFloating Then
+			If CType(resourceWrapper.Resource, ShortStackHardwareOutputResource).SignalType.Value = OutputSignalType.Floating Then
 				' Requires a binary floating output to be the target of at least one relation. The
 				' first relation's source is taken as its pair, and Item(0) throws otherwise.
 				Dim pairRes As ShortStackFloatingOutputResource = CType(resourceWrapper.Resource.GetRelationsAsTarget().Item(0).FromResource, ShortStackFloatingOutputResource)
@@ -180,7 +180,7 @@ Public Class HardwareIOsViewer
 			Return EnumTools.GetEnumMemberDescription(signalInterpret.GetType(), signalInterpret)
 		Else
 			Dim outputSignal As OutputSignalType = CType(resourceWrapper.Resource, ShortStackHardwareOutputResource).SignalType.Value
-			If outputSignal = OutputSignalType.BinaryFloating Then
+			If outputSignal = OutputSignalType.Floating Then
 				Dim floatingres As ShortStackFloatingOutputResource = CType(resourceWrapper.Resource, ShortStackHardwareOutputResource).GetFloatingResource()
 				If floatingres IsNot Nothing Then
 					' Any index other than OpenOutput is labelled Close. Without a pair, only the
@@ -207,7 +207,7 @@ Public Class HardwareIOsViewer
 	Private Function OnGetHardwareIODefaultValue(resourceWrapper As ResourceWrapper) As Object
 		If TypeOf resourceWrapper.Resource Is ShortStackHardwareOutputResource Then
 			Dim hwOutput As ShortStackHardwareOutputResource = CType(resourceWrapper.Resource, ShortStackHardwareOutputResource)
-			If hwOutput.SignalType.Value <> OutputSignalType.None Then
+			If hwOutput.SignalType.Value <> OutputSignalType.Unassigned Then
 				If hwOutput.ResourceFormat Is Nothing Then
 					Return hwOutput.Default.Value
 				Else
@@ -216,7 +216,7 @@ Public Class HardwareIOsViewer
 			End If
 		ElseIf TypeOf resourceWrapper.Resource Is ShortStackHardwareInputResource Then
 			Dim hostInput As ShortStackHardwareInputResource = CType(resourceWrapper.Resource, ShortStackHardwareInputResource)
-			If hostInput.SignalInterpretation.Value <> InputSignalInterpretation.None Then
+			If hostInput.SignalInterpretation.Value <> InputSignalInterpretation.Disconnected Then
 				If hostInput.ResourceFormat Is Nothing Then
 					Return hostInput.Default.Value
 				Else
@@ -270,7 +270,7 @@ Public Class HardwareIOsViewer
 		Select Case button.ButtonKey
 			Case "DeleteFloating"
 				If Me.SelectedRows.Count > 0 AndAlso Me.SelectedResourceWrappers.Item(0).ResourceType Is GetType(ShortStackHardwareOutputResource) Then
-					Return CType(Me.SelectedResourceWrappers.Item(0).Resource, ShortStackHardwareOutputResource).SignalType.Value = OutputSignalType.BinaryFloating
+					Return CType(Me.SelectedResourceWrappers.Item(0).Resource, ShortStackHardwareOutputResource).SignalType.Value = OutputSignalType.Floating
 				End If
 				Return False
 			Case Else

@@ -84,7 +84,7 @@ Namespace UIPlatforms.ResourceViewers.ShortStack
       ' Otherwise the base listing is used.
       If Me.SupportedResourceTypes.Count = 1 AndAlso Me.SupportedResourceTypes(0) Is GetType(ShortStackSmartVueModuleResource) Then
         Dim result = New List(Of ResourceWrapper)
-        For Each modu As ShortStackSmartVueModuleResource In Me.ResourceManager.GetResources(GetType(ShortStackSmartVueModuleResource), Me.ViewMode = Braretix.Gpl.UI.ResourceViewMode.All)
+        For Each modu As ShortStackSmartVueModuleResource In Me.ResourceManager.GetResources(GetType(ShortStackSmartVueModuleResource), Me.ViewMode = ResourceViewMode.All)
           result.AddRange(Me.CreateWrappersFromResource(modu, False))
         Next
         Return result
