@@ -152,6 +152,25 @@ Namespace Infragistics.Win.UltraWinStatusBar
         Protected Overrides Sub OnItemRemoved(item As UltraStatusPanel)
             m_Bar.Rebuild()
         End Sub
+        Public Shadows Function GetEnumerator() As PanelsEnumerator
+            Return New PanelsEnumerator(Me)
+        End Function
+    End Class
+
+    ''' <summary>Walks the panels of a status bar.</summary>
+    Public Class PanelsEnumerator
+        Private ReadOnly m_Items As IEnumerator(Of UltraStatusPanel)
+        Friend Sub New(panels As StatusPanelsCollection)
+            m_Items = DirectCast(panels, IEnumerable(Of UltraStatusPanel)).GetEnumerator()
+        End Sub
+        Public Function MoveNext() As Boolean
+            Return m_Items.MoveNext()
+        End Function
+        Public ReadOnly Property Current As UltraStatusPanel
+            Get
+                Return m_Items.Current
+            End Get
+        End Property
     End Class
 
     ''' <summary>A status bar showing its panels.</summary>

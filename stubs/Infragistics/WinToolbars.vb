@@ -1595,6 +1595,13 @@ Namespace Infragistics.Win.UltraWinToolbars
             PrimaryContext = menuItemContext
         End Sub
     End Class
+    ''' <summary>The element of the application menu's header.</summary>
+    Public Class ApplicationMenuHeaderUIElement
+        Inherits UIElement
+        Public Sub New(parent As UIElement)
+            MyBase.New(parent)
+        End Sub
+    End Class
 End Namespace
 
 Namespace Infragistics.Win.UltraWinToolbars

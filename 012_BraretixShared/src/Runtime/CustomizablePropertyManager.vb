@@ -67,6 +67,23 @@ Namespace Runtime
     ''' </summary>
     Private Shared _Values As Dictionary(Of String, Object) = New Dictionary(Of String, Object)
 
+    ''' <summary>
+    ''' The declaring type of each stored value, under the same keys.
+    ''' </summary>
+    Private Shared _Types As Dictionary(Of String, Type) = New Dictionary(Of String, Type)
+
+    Public Shared ReadOnly Property Values As Dictionary(Of String, Object)
+      Get
+        Return _Values
+      End Get
+    End Property
+
+    Public Shared ReadOnly Property Types As Dictionary(Of String, Type)
+      Get
+        Return _Types
+      End Get
+    End Property
+
 #End Region
 
 #Region " Methods "
@@ -91,6 +108,7 @@ Namespace Runtime
       End If
 
       _Values.Add(key, value)
+      _Types(key) = type
     End Sub
 
     ''' <summary>
