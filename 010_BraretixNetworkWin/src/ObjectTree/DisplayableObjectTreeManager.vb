@@ -393,6 +393,14 @@ Public MustInherit Class DisplayableObjectTreeManager
   Public Sub ResumeMultipleSelectionReplicatePropertyChange()
     If CurrentMultipleSelection IsNot Nothing Then CurrentMultipleSelection.ResumeReplicatePropertyChange()
   End Sub
+
+  ''' <summary>
+  ''' Shows on the editor of prop which selected containers a change made by the manager could
+  ''' not be copied to.
+  ''' </summary>
+  Public Sub SetWarningMessage(ByVal prop As ObjectProperty, ByVal errors As Dictionary(Of IObjectPropertyContainer, Exception))
+    If CurrentMultipleSelection IsNot Nothing Then CurrentMultipleSelection.SetPropertyReplicationWarning(prop, errors)
+  End Sub
 #End Region
 
 #Region " Unused objects "

@@ -42,6 +42,13 @@ Public Class MultipleDisplayableObject : Inherits DisplayableObject
   Public Overridable Sub ResumeReplicatePropertyChange()
   End Sub
 
+  ''' <summary>
+  ''' Reports the selected containers a change could not be copied to; the base object shows
+  ''' nothing.
+  ''' </summary>
+  Public Overridable Sub SetPropertyReplicationWarning(ByVal prop As Braretix.Shared.Properties.ObjectProperty, ByVal errors As Dictionary(Of Braretix.Shared.Properties.IObjectPropertyContainer, Exception))
+  End Sub
+
 #End Region
 
 #Region " Change Notification "

@@ -397,6 +397,20 @@ Namespace ObjectTree
             ResumeUpdate()
         End Sub
 
+        Public Overrides Sub SetPropertyReplicationWarning(prop As ObjectProperty, errors As Dictionary(Of IObjectPropertyContainer, Exception))
+            Dim containerCopyErrors = New Dictionary(Of PropertyContainerDisplayableObject, Exception)()
+            For Each item In DisplayableObjects.OfType(Of PropertyContainerDisplayableObject)()
+                If errors IsNot Nothing AndAlso errors.ContainsKey(item.Container) Then containerCopyErrors.Add(item, errors(item.Container))
+            Next
+
+            If containerCopyErrors.Count <> 0 Then
+                m_LastPropertyReplicationWarning = New Tuple(Of ObjectProperty, String)(prop, FormatPropertyReplicationWarning(containerCopyErrors))
+                ShowLastPropertyReplicationWarning()
+            Else
+                m_LastPropertyReplicationWarning = Nothing
+            End If
+        End Sub
+
         Public Sub ResumeUpdate()
             m_UpdateSuspended = False
             TreeManager.NotifyMultipleObjectsBatchUpdateFinished(Me, EventArgs.Empty)

@@ -26,5 +26,12 @@ Namespace Configuration.Common
 		Welcome
 		Discharge
 		Purge
+		' Appended for the SmartVue icon selection; values guessed (no file settles them).
+		Garden
+		Laundry
+		Cafeteria
+		AlarmValueClock
+		Schedule
+		LabelTemperature
 	End Enum
 End Namespace

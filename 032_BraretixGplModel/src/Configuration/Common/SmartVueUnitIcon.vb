@@ -85,5 +85,42 @@ Namespace Configuration.Common
 		<Description("Blink Inches")>
 		BlinkInches
 
+		''' <summary>
+		''' Template icons of the Garden, Laundry, Cafeteria, AlarmValueClock, Schedule and
+		''' LabelTemperature scenes; values guessed from 1030 on (no file settles them).
+		''' </summary>
+		<Description("Garden Hide")>
+		Garden_hide = 1030
+		<Description("Garden Show")>
+		Garden_show
+		<Description("Garden Quick")>
+		Garden_quick
+		<Description("Garden Show Quick")>
+		Garden_show_quick
+		<Description("Laundry Pressure")>
+		Laundry_pressure
+		<Description("Laundry Washing")>
+		Laundry_washing
+		<Description("Cafeteria Food")>
+		Cafeteria_food
+		<Description("Cafeteria Timer")>
+		Cafeteria_timer
+		<Description("Baby 1")>
+		Baby1
+		<Description("Baby 2")>
+		Baby2
+		<Description("Number 1")>
+		Number1
+		<Description("Number 2")>
+		Number2
+		<Description("Calendar 1")>
+		Calendar1
+		<Description("Calendar 2")>
+		Calendar2
+		<Description("Temperature")>
+		Temperature
+		<Description("Unit Temperature")>
+		UnitTemperature
+
 	End Enum
 End Namespace

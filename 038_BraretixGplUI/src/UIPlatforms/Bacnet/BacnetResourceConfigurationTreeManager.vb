@@ -675,7 +675,7 @@ Public Class BacnetResourceConfigurationTreeManager
 		If output.SignalType.Value = OutputSignalType.Floating Then
 			Return MessageBox.Show(String.Format("The output '{0}' is already member of a floating pair.{1}Do you want to create the floating pair without this output?", output.Name, Environment.NewLine), ApplicationInformation.ApplicationName, MessageBoxButtons.YesNo, MessageBoxIcon.Warning) = DialogResult.Yes
 
-		ElseIf output.SignalType.Value = OutputSignalType.Analog0To10V Then
+		ElseIf output.SignalType.Value = OutputSignalType.Analog0To10Volts Then
 			floatingOutputProperty.Value = output.Index
 			Return True
 		Else
@@ -683,7 +683,7 @@ Public Class BacnetResourceConfigurationTreeManager
 			Dim result As DialogResult = MessageBox.Show(String.Format("The output '{0}' is configured in '{1}'.{2}Do you still want to use it in a floating pair?", output.Name, signalType, Environment.NewLine), ApplicationInformation.ApplicationName, MessageBoxButtons.YesNoCancel, MessageBoxIcon.Question)
 
 			If result = DialogResult.Yes Then
-				output.SignalType.Value = OutputSignalType.Analog0To10V
+				output.SignalType.Value = OutputSignalType.Analog0To10Volts
 				floatingOutputProperty.Value = output.Index
 			End If
 
@@ -772,7 +772,7 @@ Public Class BacnetResourceConfigurationTreeManager
 				lsm.Delete()
 			Next
 
-			Dim deviceExtensionInfoList As List(Of DeviceExtensionInfo) = New BacnetDeviceExtensionInfoManager(CType(Me.Application.DevicePlatform, BacnetPlatform)).GetDeviceExtensionInfo(DeviceExtensionType.LightAndSunblindModule)
+			Dim deviceExtensionInfoList As List(Of DeviceExtensionInfo) = New BacnetDeviceExtensionInfoManager(CType(Me.Application.DevicePlatform, BacnetPlatform)).GetDeviceExtensionInfo(DeviceExtensionType.LightAndSunblind)
 
 			For Each deviceExtension As DeviceExtensionInfo In deviceExtensionInfoList
 				' One module is created per available extension, and its identifier and number are

@@ -42,7 +42,7 @@ Public Class SmartVueIconSelection
         Else
             For Each isev In EnumTools.GetEnumMembersUsingDescription(GetType(SmartVueUnitIcon))
                 ' The Hide member is listed as "(Hide)" instead of its description.
-                Dim enumName = CStr(IIf(isev.Key = SmartVueUnitIcon.Hide, "(Hide)", isev.Value))
+                Dim enumName = CStr(IIf(isev.Key = SmartVueUnitIcon.NoUnits, "(Hide)", isev.Value))
                 Me.epeUnitIcons.CustomEnumItems.Add(New CustomEnumItem(isev.Key, enumName, enumName, New SmartVueValueHolder(CInt(isev.Key))))
             Next
         End If

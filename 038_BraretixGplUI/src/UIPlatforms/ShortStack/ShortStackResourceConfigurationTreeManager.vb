@@ -823,9 +823,9 @@ Public Class ShortStackResourceConfigurationTreeManager
     End Sub
 
     Private Function AssociateOutputToFloatingPair(ByVal output As ShortStackHardwareOutputResource, ByVal floatingOutputProperty As ObjectProperty) As Boolean
-        If output.SignalType.Value = OutputSignalType.FloatingPair Then
+        If output.SignalType.Value = OutputSignalType.Floating Then
             Return MessageBox.Show(String.Format("The output '{0}' is already member of a floating pair.{1}Do you want to create the floating pair without this output?", output.Name, System.Environment.NewLine), ApplicationInformation.ApplicationName, MessageBoxButtons.YesNo, MessageBoxIcon.Warning) = DialogResult.Yes
-        ElseIf output.SignalType.Value = OutputSignalType.None Then
+        ElseIf output.SignalType.Value = OutputSignalType.Unassigned Then
             'Output is not configured
             floatingOutputProperty.Value = output.Index
             Return True
@@ -833,7 +833,7 @@ Public Class ShortStackResourceConfigurationTreeManager
             Dim previousConfiguration = EnumTools.GetEnumMemberDescription(GetType(OutputSignalType), CType(output.SignalType.Value, [Enum]))
             Dim answer = MessageBox.Show(String.Format("The output '{0}' is configured in '{1}'.{2}Do you still want to use it in a floating pair?", output.Name, previousConfiguration, System.Environment.NewLine), ApplicationInformation.ApplicationName, MessageBoxButtons.YesNoCancel, MessageBoxIcon.Question)
             If answer = DialogResult.Yes Then
-                output.SignalType.Value = OutputSignalType.None
+                output.SignalType.Value = OutputSignalType.Unassigned
                 floatingOutputProperty.Value = output.Index
             End If
 
@@ -902,7 +902,7 @@ Public Class ShortStackResourceConfigurationTreeManager
             Dim manager As New ShortStackDeviceExtensionInfoManager(CType(Application.DevicePlatform, ShortStackPlatform))
 
 
-            Dim extListInfo = manager.GetDeviceExtensionInfo(DeviceExtensionType.LightAndSunblindModule)
+            Dim extListInfo = manager.GetDeviceExtensionInfo(DeviceExtensionType.LightAndSunblind)
 
             For Each extInfo In extListInfo
                 ' Only available devices get a resource; unavailable entries are skipped.

@@ -42,7 +42,7 @@ Public Class SmartVueIconSelection
             For Each item In Tools.EnumTools.GetEnumMembersUsingDescription(GetType(SmartVueBasicCom.SmartVueUnitIcon))
                 ' None is listed as "(Hide)" only in the full list. The subsets above never offer
                 ' None.
-                Dim text As String = IIf(item.Key = SmartVueBasicCom.SmartVueUnitIcon.None, "(Hide)", item.Value)
+                Dim text As String = IIf(item.Key = SmartVueBasicCom.SmartVueUnitIcon.NoUnits, "(Hide)", item.Value)
                 epeUnitIcons.CustomEnumItems.Add(New Braretix.Network.Win.CustomEnumItem(item.Key, text, text, New SmartVueBasicCom.SmartVueValueHolder(item.Key)))
             Next
         End If
