@@ -44,6 +44,25 @@ Public Class ChangeType
         End Set
     End Property
 
+    ''' <summary>
+    ''' The variables to change given as an array; the dialog edits the first one (callers pass
+    ''' a single variable).
+    ''' </summary>
+    Public Property NetworkVariables() As INetworkVariable()
+        Get
+            Return m_NetworkVariables
+        End Get
+        Set(ByVal value As INetworkVariable())
+            m_NetworkVariables = value
+            If value IsNot Nothing AndAlso value.Length > 0 Then
+                NetworkVariable = TryCast(CObj(value(0)), NetworkVariable)
+            Else
+                NetworkVariable = Nothing
+            End If
+        End Set
+    End Property
+    Private m_NetworkVariables As INetworkVariable()
+
     Private Property MaxLength() As Integer
         Get
             Return m_MaxLength

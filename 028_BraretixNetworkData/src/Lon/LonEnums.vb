@@ -86,6 +86,9 @@ Namespace Lon
         ' The debug message code of the NeuronChip debugger and tasks (DebugMessageCode = 44,
         ' ShortStackExplicitMessageCode.StartDebugging).
         DebugService = 44
+        ' Resets a persistent value of the application to its default (data: its index and three
+        ' zero bytes). Guessed value: no file settles it.
+        NmObjectDefault = &H2F
     End Enum
 
     Public Enum ExplicitMessageServiceType
