@@ -19,7 +19,7 @@ Public Class ShortStackDataPointEditor
         MyBase.WritePropertyValue()
 
         Dim path = TryCast(BoundProperty?.Value, String)
-        If Device IsNot Nothing AndAlso Not String.IsNullOrEmpty(path) AndAlso ShortStackVariableReference.GetDataPointNode(Device, path) Is Nothing Then
+        If Device IsNot Nothing AndAlso Not String.IsNullOrEmpty(path) AndAlso ShortStackLiveVariableCreationHelper.GetDataPointNode(Device, path) Is Nothing Then
             CustomError = "The data point was not found on the device."
         Else
             CustomError = String.Empty
