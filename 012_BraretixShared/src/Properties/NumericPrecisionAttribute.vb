@@ -41,6 +41,15 @@ Namespace Properties
             Return format
         End Function
 
+        ''' <summary>
+        ''' Gets the number of decimals a property is shown with: its NumericPrecisionAttribute's count,
+        ''' else (no property or no attribute) 6, the digits a Single holds after the point.
+        ''' </summary>
+        Public Shared Function GetNumberOfDecimals(ByVal prop As ObjectProperty) As Integer
+            Dim precision As NumericPrecisionAttribute = If(prop Is Nothing, Nothing, CType(prop.GetAttribute(GetType(NumericPrecisionAttribute)), NumericPrecisionAttribute))
+            Return If(precision Is Nothing, 6, precision.NumberOfDecimals)
+        End Function
+
 	End Class
 
 End Namespace

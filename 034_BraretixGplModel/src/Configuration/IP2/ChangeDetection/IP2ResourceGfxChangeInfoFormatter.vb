@@ -92,28 +92,28 @@ Namespace Configuration.IP2.ChangeDetection
             Dim detailsCollection As New ChangeDetailCollection
 
             Select Case diff.DiffType
-                Case JsonDiffType.MismatchedObject,
-                     JsonDiffType.MismatchedArray,
-                     JsonDiffType.MismatchedString,
-                     JsonDiffType.MismatchedNumber,
-                     JsonDiffType.MismatchedBoolean,
-                     JsonDiffType.MismatchedNull,
-                     JsonDiffType.MismatchedProperty,
-                     JsonDiffType.MismatchedToken
+                Case JsonDiffType.ObjectMismatch,
+                     JsonDiffType.ArrayMismatch,
+                     JsonDiffType.DataMismatch,
+                     JsonDiffType.KeyedCollectionMismatch,
+                     JsonDiffType.ArrayItemMismatch,
+                     JsonDiffType.KeyedCollectionItemMismatch,
+                     JsonDiffType.ObjectPropertyMismatch,
+                     JsonDiffType.DataTypeMismatch
 
                     detail = IP2ResourceGfxChangeInfoFormatter.FormatJsonDiffMismatchDetail(diff)
                     detailsCollection.Add(detail)
 
-                Case JsonDiffType.MissingObject,
-                     JsonDiffType.MissingArray,
-                     JsonDiffType.MissingProperty
+                Case JsonDiffType.ArrayItemMissing,
+                     JsonDiffType.KeyedCollectionItemMissing,
+                     JsonDiffType.ObjectPropertyMissing
 
                     detail = IP2ResourceGfxChangeInfoFormatter.FormatJsonDiffMissingDetail(diff)
                     detailsCollection.Add(detail)
 
-                Case JsonDiffType.UnexpectedObject,
-                     JsonDiffType.UnexpectedArray,
-                     JsonDiffType.UnexpectedProperty
+                Case JsonDiffType.ArrayItemUnexpected,
+                     JsonDiffType.KeyedCollectionItemUnexpected,
+                     JsonDiffType.ObjectPropertyUnexpected
 
                     detail = IP2ResourceGfxChangeInfoFormatter.FormatJsonDiffUnexpectedDetail(diff)
                     detailsCollection.Add(detail)
@@ -133,8 +133,8 @@ Namespace Configuration.IP2.ChangeDetection
             Dim actualValue As String
 
             Select Case diff.DiffType
-                Case JsonDiffType.MismatchedProperty,
-                     JsonDiffType.MismatchedBoolean
+                Case JsonDiffType.ObjectPropertyMismatch,
+                     JsonDiffType.KeyedCollectionItemMismatch
 
                     ' These types must carry JProperty tokens on both sides. The property values
                     ' are shown, not the properties themselves.
@@ -143,7 +143,7 @@ Namespace Configuration.IP2.ChangeDetection
 
                 ' The tokens differ in kind, so JSON token types such as Object and Array are
                 ' shown instead of values.
-                Case JsonDiffType.MismatchedToken
+                Case JsonDiffType.DataTypeMismatch
                     '// Json with different types (differences in schema ...)
                     expectedValue = diff.Expected.Type.ToString
                     actualValue = diff.Actual.Type.ToString
@@ -174,8 +174,8 @@ Namespace Configuration.IP2.ChangeDetection
             Dim actualValue As String
 
             Select Case diff.DiffType
-                Case JsonDiffType.MissingProperty,
-                     JsonDiffType.MissingArray
+                Case JsonDiffType.ObjectPropertyMissing,
+                     JsonDiffType.KeyedCollectionItemMissing
 
                     ' These types must carry a JProperty as Expected.
                     expectedValue = JsonDiffTextWritingHelper.FormatValue(TryCast(diff.Expected, JProperty).Value)
@@ -196,7 +196,7 @@ Namespace Configuration.IP2.ChangeDetection
         ''' </summary>
         Private Shared Function TryFormatJsonDiffMissingReferenceDetail(diff As JsonDiff, ByRef detail As ChangeDetail) As Boolean
             '// Check for resource with reference to custom rule
-            If diff.DiffType <> JsonDiffType.MissingObject Then
+            If diff.DiffType <> JsonDiffType.ArrayItemMissing Then
                 Return False
             End If
 
@@ -245,8 +245,8 @@ Namespace Configuration.IP2.ChangeDetection
             Dim actualValue As String
 
             Select Case diff.DiffType
-                Case JsonDiffType.UnexpectedProperty,
-                     JsonDiffType.UnexpectedArray
+                Case JsonDiffType.ObjectPropertyUnexpected,
+                     JsonDiffType.KeyedCollectionItemUnexpected
 
                     expectedValue = Nothing
                     actualValue = JsonDiffTextWritingHelper.FormatValue(TryCast(diff.Actual, JProperty).Value)
@@ -265,7 +265,7 @@ Namespace Configuration.IP2.ChangeDetection
         ''' </summary>
         Private Shared Function TryFormatJsonDiffUnexpectedReferenceDetail(diff As JsonDiff, ByRef detail As ChangeDetail) As Boolean
             '// Check for resource instance unknown from project
-            If diff.DiffType <> JsonDiffType.UnexpectedObject Then
+            If diff.DiffType <> JsonDiffType.ArrayItemUnexpected Then
                 Return False
             End If
 

@@ -39,7 +39,7 @@ Namespace Configuration.IP2.ChangeDetection
             diffAnalyzer.Rules.Add(New JsonDiffFloatCompareRule(New JsonDiffRegExPath("\.maximum$"),
                                                                 NumericPrecisionAttribute.GetNumberOfDecimals(hardwareOutputResource.Maximum)))
             ' Analog outputs get no precision rule for default-value.
-            If hardwareOutputResource.ObjectType <> Network.Data.Bacnet.ObjectType.ANALOG_OUTPUT Then
+            If hardwareOutputResource.ObjectType <> Network.Data.Bacnet.ObjectType.AnalogOutput Then
                 diffAnalyzer.Rules.Add(New JsonDiffFloatCompareRule(New JsonDiffRegExPath("\.default-value$"),
                                                                     NumericPrecisionAttribute.GetNumberOfDecimals(hardwareOutputResource.[Default])))
             End If
@@ -99,7 +99,7 @@ Namespace Configuration.IP2.ChangeDetection
             diffAnalyzer.Rules.Add(New JsonDiffFloatCompareRule(New JsonDiffRegExPath("\.max-pres-value$"),
                                                                 NumericPrecisionAttribute.GetNumberOfDecimals(hardwareInputResource.Maximum)))
             ' Analog inputs get no precision rule for default-value.
-            If hardwareInputResource.ObjectType <> Network.Data.Bacnet.ObjectType.ANALOG_INPUT Then
+            If hardwareInputResource.ObjectType <> Network.Data.Bacnet.ObjectType.AnalogInput Then
                 diffAnalyzer.Rules.Add(New JsonDiffFloatCompareRule(New JsonDiffRegExPath("\.default-value$"),
                                                                     NumericPrecisionAttribute.GetNumberOfDecimals(hardwareInputResource.[Default])))
             End If

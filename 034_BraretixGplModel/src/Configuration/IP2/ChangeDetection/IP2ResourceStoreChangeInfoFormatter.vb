@@ -73,20 +73,20 @@ Namespace Configuration.IP2.ChangeDetection
                 ' Types not listed here add no detail at all, so a new ZipDiffType needs a case
                 ' here before it appears in the list.
                 Select Case diff.DiffType
-                    Case ZipDiffType.MismatchZipContent,
-                         ZipDiffType.MismatchZipEntryData
+                    Case ZipDiffType.ArchiveMismatch,
+                         ZipDiffType.ArchiveEntryMismatch
                         details.Add(FormatZipDiffMismatchDetail(diff, storePathPrefix))
 
-                    Case ZipDiffType.MissingZipContent,
-                         ZipDiffType.MissingZipEntry
+                    Case ZipDiffType.ArchiveMissing,
+                         ZipDiffType.ArchiveEntryMissing
                         details.Add(FormatZipDiffMissingDetail(diff, storePathPrefix))
 
-                    Case ZipDiffType.UnexpectedZipContent,
-                         ZipDiffType.UnexpectedZipEntry
+                    Case ZipDiffType.ArchiveUnexpected,
+                         ZipDiffType.ArchiveEntryUnexpected
                         details.Add(FormatZipDiffUnexpectedDetail(diff, storePathPrefix))
 
-                    Case ZipDiffType.InvalidZipContent,
-                         ZipDiffType.InvalidZipEntryData
+                    Case ZipDiffType.ArchiveInvalid,
+                         ZipDiffType.ArchiveEntryInvalid
                         details.Add(FormatZipDiffInvalidDetail(diff, storePathPrefix))
                 End Select
 
@@ -107,10 +107,10 @@ Namespace Configuration.IP2.ChangeDetection
             Dim expectedValue As String = String.Empty
             Dim actualValue As String = String.Empty
 
-            If diff.DiffType = ZipDiffType.MismatchZipContent Then
+            If diff.DiffType = ZipDiffType.ArchiveMismatch Then
                 expectedValue = If(diff.Expected Is Nothing, String.Empty, $"Binary compressed data (Size={diff.Expected.Length})")
                 actualValue = If(diff.Actual Is Nothing, String.Empty, $"Binary compressed data (Size={diff.Actual.Length})")
-            ElseIf diff.DiffType = ZipDiffType.MismatchZipEntryData Then
+            ElseIf diff.DiffType = ZipDiffType.ArchiveEntryMismatch Then
                 expectedValue = If(diff.Expected Is Nothing, String.Empty, $"Binary entry (Size={diff.Expected.Length})")
                 actualValue = If(diff.Actual Is Nothing, String.Empty, $"Binary entry (Size={diff.Actual.Length})")
             End If
@@ -130,9 +130,9 @@ Namespace Configuration.IP2.ChangeDetection
             Dim expectedValue As String = String.Empty
             Dim actualValue As String = String.Empty
 
-            If diff.DiffType = ZipDiffType.MissingZipContent Then
+            If diff.DiffType = ZipDiffType.ArchiveMissing Then
                 expectedValue = If(diff.Expected Is Nothing, String.Empty, $"Binary compressed data (Size={diff.Expected.Length})")
-            ElseIf diff.DiffType = ZipDiffType.MissingZipEntry Then
+            ElseIf diff.DiffType = ZipDiffType.ArchiveEntryMissing Then
                 expectedValue = If(diff.Expected Is Nothing, String.Empty, $"Binary entry (Size={diff.Expected.Length})")
             End If
 
@@ -151,9 +151,9 @@ Namespace Configuration.IP2.ChangeDetection
             Dim expectedValue As String = String.Empty
             Dim actualValue As String = String.Empty
 
-            If diff.DiffType = ZipDiffType.UnexpectedZipContent Then
+            If diff.DiffType = ZipDiffType.ArchiveUnexpected Then
                 actualValue = If(diff.Actual Is Nothing, String.Empty, $"Binary compressed data (Size={diff.Actual.Length})")
-            ElseIf diff.DiffType = ZipDiffType.UnexpectedZipEntry Then
+            ElseIf diff.DiffType = ZipDiffType.ArchiveEntryUnexpected Then
                 actualValue = If(diff.Actual Is Nothing, String.Empty, $"Binary entry (Size={diff.Actual.Length})")
             End If
 
@@ -172,10 +172,10 @@ Namespace Configuration.IP2.ChangeDetection
             Dim expectedValue As String = String.Empty
             Dim actualValue As String = String.Empty
 
-            If diff.DiffType = ZipDiffType.InvalidZipContent Then
+            If diff.DiffType = ZipDiffType.ArchiveInvalid Then
                 expectedValue = If(diff.Expected Is Nothing, String.Empty, $"Invalid binary compressed data (Size={diff.Expected.Length})")
                 actualValue = If(diff.Actual Is Nothing, String.Empty, $"Invalid binary compressed data (Size={diff.Actual.Length})")
-            ElseIf diff.DiffType = ZipDiffType.InvalidZipEntryData Then
+            ElseIf diff.DiffType = ZipDiffType.ArchiveEntryInvalid Then
                 expectedValue = If(diff.Expected Is Nothing, String.Empty, $"Invalid binary entry (Size={diff.Expected.Length})")
                 actualValue = If(diff.Actual Is Nothing, String.Empty, $"Invalid binary entry (Size={diff.Actual.Length})")
             End If

@@ -619,7 +619,7 @@ Namespace Configuration.IP2.Synchronization
             If Not entryObject.TryGetValue("headers", headersToken) Then Return False
 
             For Each jHeader As JProperty In DirectCast(headersToken, JObject).Properties()
-                Dim header As New Parameter With {
+                Dim header As New Parameter(jHeader.Name, jHeader.Value.ToString(), ParameterType.HttpHeader) With {
                     .Name = jHeader.Name,
                     .Value = jHeader.Value.ToString(),
                     .Type = ParameterType.HttpHeader

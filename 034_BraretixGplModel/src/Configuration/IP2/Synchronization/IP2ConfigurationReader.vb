@@ -205,7 +205,7 @@ Namespace Configuration.IP2.Synchronization
 
             ' Only ownership relations whose target is an IP2 resource count.
             For Each relationship In ownerResource.GetRelationsAsSource()
-                If TypeOf relationship.ToResource Is IIP2Resource AndAlso relationship.Type = ResourceRelationshipType.Ownership Then
+                If TypeOf relationship.ToResource Is IIP2Resource AndAlso relationship.Type = ResourceRelationshipType.SingleOwnership Then
                     resourcesToRead.Add(DirectCast(relationship.ToResource, IIP2Resource))
                 End If
             Next

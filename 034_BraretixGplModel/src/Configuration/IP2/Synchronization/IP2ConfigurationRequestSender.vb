@@ -67,7 +67,7 @@ Namespace Configuration.IP2.Synchronization
         Public Function SendRequestAsync(request As IP2ConfigurationRequest, cancellationToken As Threading.CancellationToken, errorMode As IP2ConfigurationRequestErrorHandlingMode) As Task(Of IP2ConfigurationResult)
             ' Runs on a thread-pool thread, so every event is raised there and not on the caller's
             ' thread.
-            Return Task.Run(Function() Me.InternalSendRequest(request, cancellationToken, errorMode))
+            Return System.Threading.Tasks.Task.Run(Function() Me.InternalSendRequest(request, cancellationToken, errorMode))
         End Function
 
         Public Function SendRequests(requests As List(Of IP2ConfigurationRequest)) As List(Of IP2ConfigurationResult)
@@ -91,7 +91,7 @@ Namespace Configuration.IP2.Synchronization
         End Function
 
         Public Function SendRequestsAsync(requests As List(Of IP2ConfigurationRequest), cancellationToken As Threading.CancellationToken, errorMode As IP2ConfigurationRequestErrorHandlingMode) As Task(Of List(Of IP2ConfigurationResult))
-            Return Task.Run(Function() Me.InternalSendRequests(requests, cancellationToken, errorMode))
+            Return System.Threading.Tasks.Task.Run(Function() Me.InternalSendRequests(requests, cancellationToken, errorMode))
         End Function
 
         Private Function InternalSendRequest(request As IP2ConfigurationRequest, cancellationToken As Threading.CancellationToken?, errorMode As IP2ConfigurationRequestErrorHandlingMode) As IP2ConfigurationResult

@@ -223,7 +223,7 @@ Namespace Configuration.IP2.Synchronization
 
             Next
 
-            For Each config In ignoredDevices
+            For Each config As GfxServiceDeviceConfigurationInfo In ignoredDevices
                 OnDeleteConfiguration(config)
             Next
 

@@ -63,7 +63,7 @@ Namespace Configuration.IP2.Synchronization
 
                 ' Points in IP2 are represented as a key-value pairs object by default but the base class representation is a JSON array
                 ' The array representation is more efficient to parse
-                propertyAttributes.AddAttribute(resource.Points, New Global.Braretix.Shared.Properties.JsonCollectionRepresentationAttribute(Global.Braretix.Shared.Properties.JsonCollectionRepresentation.JsonArray))
+                propertyAttributes.AddAttribute(resource.Points, New Global.Braretix.Shared.Properties.JsonCollectionRepresentationAttribute(Global.Braretix.Shared.Properties.JsonCollectionRepresentation.AsArray))
 
             End If
 

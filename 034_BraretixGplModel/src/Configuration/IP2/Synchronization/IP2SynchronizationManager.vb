@@ -596,7 +596,7 @@ Public Class IP2SynchronizationManager
         For Each bacnetResource In bacnetResources
             ' Each tuple holds a property reference, a priority and a value. Here only priority 16
             ' of the present value is released.
-            propertyValues.Add(New Tuple(Of ObjectPropertyReference, Integer, Object)(New ObjectPropertyReference(bacnetResource.GetObjectIdentifier(), PropertyIdentifier.PROP_PRESENT_VALUE), 16, Nothing))
+            propertyValues.Add(New Tuple(Of ObjectPropertyReference, Integer, Object)(New ObjectPropertyReference(bacnetResource.GetObjectIdentifier(), PropertyIdentifier.PresentValue), 16, Nothing))
         Next
 
         'Do we have some values to write?
@@ -633,16 +633,16 @@ Public Class IP2SynchronizationManager
             If Not resource.IsRemote Then
                 ' Out-of-service is reset only when requested and only for objects exposing that
                 ' property.
-                If resetOutOfService AndAlso resource.HasPropertyIdentifier(PropertyIdentifier.PROP_OUT_OF_SERVICE) Then
-                    propertyValues.Add(New Tuple(Of ObjectPropertyReference, Integer, Object)(New ObjectPropertyReference(resource.GetObjectIdentifier(), PropertyIdentifier.PROP_OUT_OF_SERVICE), 0, False))
+                If resetOutOfService AndAlso resource.HasPropertyIdentifier(PropertyIdentifier.OutOfService) Then
+                    propertyValues.Add(New Tuple(Of ObjectPropertyReference, Integer, Object)(New ObjectPropertyReference(resource.GetObjectIdentifier(), PropertyIdentifier.OutOfService), 0, False))
                 End If
                 ' Priority slots are cleared only on commandable objects. A non-commandable object
                 ' still gets its out-of-service reset if requested.
-                If resource.HasPriorityTable(BacnetObjectPriorityTableCheckMethod.Commandable) Then
+                If resource.HasPriorityTable(BacnetObjectPriorityTableCheckMethod.CheckObjectType) Then
                     For Each priority In priorities
                         ' A Nothing value at a priority acts like a BACnet NULL write and releases
                         ' that command slot.
-                        propertyValues.Add(New Tuple(Of ObjectPropertyReference, Integer, Object)(New ObjectPropertyReference(resource.GetObjectIdentifier(), PropertyIdentifier.PROP_PRESENT_VALUE), priority, Nothing))
+                        propertyValues.Add(New Tuple(Of ObjectPropertyReference, Integer, Object)(New ObjectPropertyReference(resource.GetObjectIdentifier(), PropertyIdentifier.PresentValue), priority, Nothing))
                     Next
                 End If
             End If
@@ -673,7 +673,7 @@ Public Class IP2SynchronizationManager
     ''' <param name="syncTask">The current syncrhonization task</param>
     Private Sub ReleaseEmergencyOverridesValues(manager As SynchronizationManager, syncTask As SynchronizationTaskInfo)
         'Reset Priority(s)
-        ReinitializeValues(manager, syncTask, ResourceManager.GetResources(Of IBacnetObjectInfoProvider)(True), CommandPriority.Priority1)
+        ReinitializeValues(manager, syncTask, ResourceManager.GetResources(Of IBacnetObjectInfoProvider)(True), CommandPriority.ManualLifeSafety)
     End Sub
 
     ''' <summary>
@@ -683,7 +683,7 @@ Public Class IP2SynchronizationManager
     ''' <param name="syncTask">The current syncrhonization task</param>
     Private Sub ReleaseOverridesValues(manager As SynchronizationManager, syncTask As SynchronizationTaskInfo)
         'Reset Priority 8 and Out-Of-Service
-        ReinitializeValues(manager, syncTask, ResourceManager.GetResources(Of IBacnetObjectInfoProvider)(True), CommandPriority.Priority8, True)
+        ReinitializeValues(manager, syncTask, ResourceManager.GetResources(Of IBacnetObjectInfoProvider)(True), CommandPriority.ManualOperator, True)
     End Sub
 
     ''' <summary>
@@ -751,7 +751,7 @@ Public Class IP2SynchronizationManager
         Dim refs As New List(Of ObjectPropertyReference)
         Dim resourcesByInstanceNumber As New Dictionary(Of Integer, BacnetIPObjectValueResource)
         For Each res As BacnetIPObjectValueResource In resources
-            refs.Add(New ObjectPropertyReference(res.GetObjectIdentifier(), PropertyIdentifier.PROP_PRIORITY_ARRAY))
+            refs.Add(New ObjectPropertyReference(res.GetObjectIdentifier(), PropertyIdentifier.PriorityArray))
             ' Keyed on the converted object identifier. Dictionary.Add throws on a duplicate
             ' identifier, and CInt throws OverflowException for a value above Int32.MaxValue.
             resourcesByInstanceNumber.Add(CInt(res.GetObjectIdentifier().ToUInt32()), res)
@@ -820,7 +820,7 @@ Public Class IP2SynchronizationManager
         ' because TAC Core write to PA8 and NOT to PA16).
         Dim relinquishValuesToWrite As New List(Of Tuple(Of ObjectPropertyReference, Integer, Object))
         For Each resource As BacnetIPObjectValueResource In resourcesToWriteBack
-            Dim refRelinquishDefault = New ObjectPropertyReference(resource.GetObjectIdentifier(), PropertyIdentifier.PROP_RELINQUISH_DEFAULT)
+            Dim refRelinquishDefault = New ObjectPropertyReference(resource.GetObjectIdentifier(), PropertyIdentifier.RelinquishDefault)
             ' Anything other than analog, binary or multi-state value resources matches no Case
             ' and gets no relinquish default write.
             Select Case True
