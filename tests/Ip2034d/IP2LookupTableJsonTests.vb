@@ -23,12 +23,13 @@ Public Class IP2LookupTableJsonTests
         writers.RegisterObjectWriter(GetType(BacnetIPLookupTable), GetType(IP2LookupTableJsonWriter))
         writers.RegisterObjectWriter(GetType(BacnetIPLookupTableEntry), GetType(IP2LookupTableEntryJsonWriter))
 
-        Dim json = ObjectJsonHelper.WriteToJToken(Table(1, 2, 0, 0, 3, 4, 0, 0, 5, 6), New JObject(), False, writers)
+        Dim node As New JProperty("lookup-table", Nothing)
+        ObjectJsonHelper.WriteToJToken(Table(1, 2, 0, 0, 3, 4, 0, 0, 5, 6), node, False, writers)
 
-        Dim entries = json.Descendants().OfType(Of JArray)().Single()
+        ' The table is its entries: an array of x/y pairs, cut after the second (0, 0) pair.
+        Dim entries = DirectCast(node.Value, JArray)
         Assert.Equal({1.0, 0.0, 3.0}, entries.Select(Function(e) CDbl(e("x"))).ToArray())
         Assert.Equal({2.0, 0.0, 4.0}, entries.Select(Function(e) CDbl(e("y"))).ToArray())
-        Assert.Null(json.SelectToken("..Name"))
     End Sub
 
     <Fact>
@@ -38,7 +39,7 @@ Public Class IP2LookupTableJsonTests
         readers.RegisterObjectReader(GetType(BacnetIPLookupTableEntry), GetType(IP2LookupTableEntryJsonReader))
         Dim target = Table(9, 9, 9, 9, 9, 9)
 
-        ObjectJsonHelper.ReadFromJToken(target, JObject.Parse("{""Entries"": [{""x"": 1.5, ""y"": 2}, {""x"": 3, ""y"": 4}]}"), False, readers)
+        ObjectJsonHelper.ReadFromJToken(target, JArray.Parse("[{""x"": 1.5, ""y"": 2}, {""x"": 3, ""y"": 4}]"), False, readers)
 
         Assert.Equal(3, target.Entries.Value.Count)
         Assert.Equal({1.5, 3.0}, {target.Entries.Value(0).XValue.Value, target.Entries.Value(1).XValue.Value})
