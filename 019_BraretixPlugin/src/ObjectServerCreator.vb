@@ -60,6 +60,9 @@ Partial Public NotInheritable Class ObjectServerCreator
     End Function
 
     Friend Shared Function GetTunnels(settings As Dictionary(Of String, String)) As List(Of BcpTunnelEndPointInfo)
+        ' No tunnels setting means a direct connection: the communication managers take any list,
+        ' even an empty one, as tunneled and then send no login.
+        If String.IsNullOrEmpty(GetSetting(settings, "tunnels")) Then Return Nothing
         Dim tunnels As New List(Of BcpTunnelEndPointInfo)
 
         For Each tunnel As String In GetSetting(settings, "tunnels").Split(New Char() {";"c}, StringSplitOptions.RemoveEmptyEntries)
