@@ -333,6 +333,8 @@ Public Class BcpStandInServer
             SyncLock m_Station
                 file = device.Elements("DeviceFile").FirstOrDefault(Function(x) CInt(x.Attribute("instance")) = instance)
                 If file IsNot Nothing Then data = FromHex(CStr(file.Attribute("value")))
+                ' A size longer than the content: a file of that length, its unwritten bytes 0xFF (blank flash).
+                If file IsNot Nothing AndAlso file.Attribute("size") IsNot Nothing AndAlso CInt(file.Attribute("size")) > data.Length Then data = data.Concat(Enumerable.Repeat(CByte(&HFF), CInt(file.Attribute("size")) - data.Length)).ToArray()
             End SyncLock
             errorClass = If(file Is Nothing, ErrorClass.Object, ErrorClass.Services)
             errorCode = If(file Is Nothing, ErrorCode.UnknownObject, If(Not streamAccess, ErrorCode.InvalidFileAccessMethod, ErrorCode.InvalidFileStartPosition))

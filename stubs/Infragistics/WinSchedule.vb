@@ -492,6 +492,17 @@ Namespace Infragistics.Win.UltraWinSchedule
         Public Sub New(startDate As Date, endDate As Date)
             MyBase.New(startDate, endDate)
         End Sub
+        ' The range's first and last days (their dates; the range knows no calendar info).
+        Public ReadOnly Property FirstDay As Day
+            Get
+                Return New Day(Nothing, StartDate)
+            End Get
+        End Property
+        Public ReadOnly Property LastDay As Day
+            Get
+                Return New Day(Nothing, EndDate)
+            End Get
+        End Property
     End Class
 
     Public Class SelectedDateRanges

@@ -45,7 +45,7 @@ Namespace Infragistics.Win.UltraWinSchedule
 
     ''' <summary>The selected time slots of a day view.</summary>
     Public Class SelectedTimeSlotRange
-        Public Property StartDateTime As Date
+        Public Property StartDateTime As Date = Date.Today
         Public Property EndDateTime As Date
     End Class
 

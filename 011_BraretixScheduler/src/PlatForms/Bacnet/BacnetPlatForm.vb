@@ -44,7 +44,7 @@ Namespace PlatForms.Bacnet
             Dim backnetService = Device.GetService(Of IBacnetService)()
             ' The handler is attached before the state read, so a failing read below still leaves
             ' connection changes forwarded.
-            AddHandler Device.GetService(Of IConnectionService)().ConnectionStateChanged, AddressOf OnNetworkDeviceConnectionStateChanged
+            AddHandler Device.GetRoot().GetService(Of IConnectionService)().ConnectionStateChanged, AddressOf OnNetworkDeviceConnectionStateChanged
             ' If the BACnet state cannot be read, DeviceIsConfigOnline keeps the value it had
             ' before this call.
             Try
@@ -62,7 +62,7 @@ Namespace PlatForms.Bacnet
             ' The handler is removed only while a device is still set. It is removed from the same
             ' connection service it was added to.
             If Device IsNot Nothing Then
-                RemoveHandler Device.GetService(Of IConnectionService)().ConnectionStateChanged, AddressOf OnNetworkDeviceConnectionStateChanged
+                RemoveHandler Device.GetRoot().GetService(Of IConnectionService)().ConnectionStateChanged, AddressOf OnNetworkDeviceConnectionStateChanged
             End If
         End Sub
 #End Region
@@ -244,7 +244,7 @@ Namespace PlatForms.Bacnet
 #Region "Overriders"
 
         Public Overrides Function DeviceIsOnline() As Boolean
-            Dim connService = Device.GetService(Of IConnectionService)()
+            Dim connService = Device.GetRoot().GetService(Of IConnectionService)()
             Dim dbInfo = Device.GetService(Of IDatabaseDeviceInformationService)()
             Dim bacService = Device.GetService(Of IBacnetService)()
             ' The refresh is throttled in two ways: at most once per
