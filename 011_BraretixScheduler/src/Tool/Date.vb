@@ -1045,7 +1045,7 @@ Namespace Tool
             If Tool.Date.IsValidDate(dayStart, monthStart, yearStart, UI.Enums.StaticWeekDayMenu.Any) AndAlso Tool.Date.IsValidDate(dayEnd, monthEnd, yearEnd, UI.Enums.StaticWeekDayMenu.Any) Then
                 Dim rangeResult As Model.Enums.CompareResult = Tool.Date.ComparingBinaryDates(dayStart, monthStart, yearStart, dayEnd, monthEnd, yearEnd)
 
-                If rangeResult = Model.Enums.CompareResult.Greater OrElse rangeResult = Model.Enums.CompareResult.None Then
+                If rangeResult = Model.Enums.CompareResult.Less OrElse rangeResult = Model.Enums.CompareResult.None Then
                     Return True
                 Else
                     ' A start later than the end passes only when either year is Any.

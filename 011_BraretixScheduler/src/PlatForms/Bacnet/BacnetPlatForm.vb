@@ -58,12 +58,12 @@ Namespace PlatForms.Bacnet
 
 #Region "Dispose"
         Protected Overrides Sub Dispose(ByVal disposing As Boolean)
-            MyBase.Dispose(disposing)
             ' The handler is removed only while a device is still set. It is removed from the same
             ' connection service it was added to.
             If Device IsNot Nothing Then
                 RemoveHandler Device.GetRoot().GetService(Of IConnectionService)().ConnectionStateChanged, AddressOf OnNetworkDeviceConnectionStateChanged
             End If
+            MyBase.Dispose(disposing)
         End Sub
 #End Region
 
