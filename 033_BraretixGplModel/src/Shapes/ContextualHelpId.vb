@@ -17,6 +17,8 @@ Namespace Shapes
         IPSmartSensorCondition = 3010
         IPSmartSensorConditionSelector = 3011
         Sht10IOListing_NotificationClass = 3012
+        IP2_InputBlockSensorsIp20 = 3013
+        Optional_None = 3014
     End Enum
 
 End Namespace

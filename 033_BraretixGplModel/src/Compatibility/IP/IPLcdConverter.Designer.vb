@@ -283,7 +283,7 @@ Public Class IPLcdConverter
 			Dim def As LcdScreenColorDefinition = LcdScreenColorHelper.GetColorDefinitionByColorName([current].ColorName)
 			toResource.MainScreenLines.Value.Add(New IPConfig.LcdScreenTextLineInfo([current].Text, [current].IsBold, If(def Is Nothing, 0, def.ColorCodeValue)))
 		Next
-		toResource.AboutScreenStyle.Value = fromConfigHolder.AboutPageDisplayStyle
+		toResource.AboutScreenStyle.Value = GetAboutScreenStyleFromAboutPageDisplayStyle(fromConfigHolder.AboutPageDisplayStyle)
 		toResource.AboutImage.Value = fromConfigHolder.AboutPageImage
 		toResource.AboutImagePadding.Value = fromConfigHolder.AboutPageImagePadding
 		toResource.AboutScreenLines.Value.Clear()
@@ -327,6 +327,13 @@ Public Class IPLcdConverter
 			toResource.DefaultLanguage.Value = toResource.Languages.Value(0).DisplayName.Value
 		End If
 	End Sub
+
+	''' <summary>
+	''' Gives the about screen style the IP LCD screen takes for a common about page style: the same style here.
+	''' </summary>
+	Protected Overridable Function GetAboutScreenStyleFromAboutPageDisplayStyle(aboutPageDisplayStyle As LcdScreenAboutPageDisplayStyle) As LcdScreenAboutPageDisplayStyle
+		Return aboutPageDisplayStyle
+	End Function
 
 End Class
 End Namespace

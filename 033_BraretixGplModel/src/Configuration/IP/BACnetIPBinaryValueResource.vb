@@ -137,7 +137,7 @@ Namespace Configuration.IP
             Properties.Add(New GenericProperty(Of BacnetIPAlarm)(Me, "Alarm", New BacnetIPBInaryAlarm()))
 
             ' mise à jour ordre des propriétés
-            Properties.MoveItemToIndex(TagsProperty, Properties.IndexOf(AlarmProperty) - 1)
+            Properties.MoveItemToIndex(Tags, Properties.IndexOf(AlarmProperty) - 1)
 
             ' display units
             MinimumOnTime.FreezeUnits = True

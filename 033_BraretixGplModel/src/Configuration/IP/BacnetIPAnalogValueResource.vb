@@ -128,7 +128,7 @@ Namespace Configuration.IP
             Properties.Add(New GenericProperty(Of BacnetIPAlarm)(Me, "Alarm", New BacnetIPAnalogAlarm()))
 
             ' mise à jour ordre des propriétés
-            Properties.MoveItemToIndex(TagsProperty, Properties.IndexOf(AlarmProperty) - 1)
+            Properties.MoveItemToIndex(Tags, Properties.IndexOf(AlarmProperty) - 1)
 
             ' Resource
             AlarmProperty.Value.SetResource(Me)

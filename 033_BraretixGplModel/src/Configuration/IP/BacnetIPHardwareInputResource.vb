@@ -693,7 +693,7 @@ Namespace Configuration.IP
             Me.Properties.AddRange(properties)
             ' Places the tags property by the alarm property, using the alarm's current position
             ' minus one.
-            Me.Properties.MoveItemToIndex(MyBase.TagsProperty, Me.Properties.IndexOf(Me.AlarmProperty) - 1)
+            Me.Properties.MoveItemToIndex(MyBase.Tags, Me.Properties.IndexOf(Me.AlarmProperty) - 1)
 
             ' These properties get their base units from the Update*Unit methods, driven by signal
             ' type or object unit.
@@ -712,7 +712,7 @@ Namespace Configuration.IP
             ' operational for any interpretation except Disconnected.
             Me.InitializeTrendingProperties()
             Me.GenerateTrendLogProperty.AddAttribute(New [Shared].Properties.OperationalAttribute(False))
-            Me.TagsProperty.AddAttribute(New [Shared].Properties.OperationalAttribute(False))
+            Me.Tags.AddAttribute(New [Shared].Properties.OperationalAttribute(False))
 
             ' The table resize and label update run under m_ManualChange, so they trigger no
             ' change handlers.
@@ -2365,9 +2365,9 @@ Namespace Configuration.IP
             Using UpdateScope As PropertyAttributeBatchUpdateScope = [Shared].Properties.PropertyAttributeBatchUpdateScope.Acquire(Me)
                 Select Case action
                     Case ConfigurationAction.Assign
-                        UpdateScope.BatchUpdater.QueuePropertyAttributeAddition(Me.TagsProperty, New [Shared].Properties.OperationalAttribute(Me.SignalInterpretation.Value <> BacnetIPInputSignalInterpretation.Disconnected))
+                        UpdateScope.BatchUpdater.QueuePropertyAttributeAddition(Me.Tags, New [Shared].Properties.OperationalAttribute(Me.SignalInterpretation.Value <> BacnetIPInputSignalInterpretation.Disconnected))
                     Case Else
-                        UpdateScope.BatchUpdater.QueuePropertyAttributeAddition(Me.TagsProperty, New [Shared].Properties.OperationalAttribute(False))
+                        UpdateScope.BatchUpdater.QueuePropertyAttributeAddition(Me.Tags, New [Shared].Properties.OperationalAttribute(False))
                 End Select
             End Using
         End Sub

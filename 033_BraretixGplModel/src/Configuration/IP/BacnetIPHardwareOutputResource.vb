@@ -472,7 +472,7 @@ Namespace Configuration.IP
             Properties.AddRange(propertyList)
 
             'Ensure that the alarm property is always added after the tag property as these properties are serialized together as one alarm configuration.
-            Properties.MoveItemToIndex(TagsProperty, Properties.IndexOf(AlarmProperty) - 1)
+            Properties.MoveItemToIndex(Tags, Properties.IndexOf(AlarmProperty) - 1)
 
             ' Units are frozen so the user cannot switch the display unit of these fields. Their
             ' base units are driven by the signal type and the object unit.
@@ -492,7 +492,7 @@ Namespace Configuration.IP
 
             GenerateTrendLogProperty.AddAttribute(New OperationalAttribute(False))
 
-            TagsProperty.AddAttribute(New OperationalAttribute(False))
+            Tags.AddAttribute(New OperationalAttribute(False))
 
             ' Saving commits the freshly built properties as the baseline, so a new resource does
             ' not start with pending changes.
@@ -992,7 +992,7 @@ Namespace Configuration.IP
 
             ' On Reset every expression below is False, so all these properties become
             ' non-operational until Assign recomputes them from the current signal type.
-            TagsProperty.AddAttribute(New OperationalAttribute(action = ConfigurationAction.Assign AndAlso SignalType.Value <> BacnetIPOutputSignalType.Unassigned))
+            Tags.AddAttribute(New OperationalAttribute(action = ConfigurationAction.Assign AndAlso SignalType.Value <> BacnetIPOutputSignalType.Unassigned))
 
             PersistBinaryStats.AddAttribute(New OperationalAttribute(action = ConfigurationAction.Assign AndAlso SignalType.Value = BacnetIPOutputSignalType.Digital))
             BroadcastMode.AddAttribute(New OperationalAttribute(action = ConfigurationAction.Assign AndAlso SignalType.Value <> BacnetIPOutputSignalType.Unassigned))

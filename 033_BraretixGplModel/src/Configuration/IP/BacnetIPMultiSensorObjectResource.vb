@@ -206,7 +206,7 @@ Namespace Configuration.IP
 
 
       ' Places the tags property at the index one before the alarm property's current position.
-      Properties.MoveItemToIndex(TagsProperty, Properties.IndexOf(AlarmProperty) - 1)
+      Properties.MoveItemToIndex(Tags, Properties.IndexOf(AlarmProperty) - 1)
 
       ' Unit cannot be changed
       CovPeriod.FreezeUnits = True

@@ -94,7 +94,7 @@ Namespace Configuration.IP
             Properties.Add(New GenericProperty(Of BacnetIPAlarm)(Me, "Alarm", New BacnetIPMultiStateAlarm()))
 
             ' mise à jour ordre des propriétés
-            Properties.MoveItemToIndex(TagsProperty, Properties.IndexOf(AlarmProperty) - 1)
+            Properties.MoveItemToIndex(Tags, Properties.IndexOf(AlarmProperty) - 1)
 
             ' resource
             AlarmProperty.Value.SetResource(Me)

@@ -132,7 +132,7 @@ Public Class BacnetIPNotificationClassResource
       Me.Properties.Add(New [Shared].Properties.GenericProperty(Of [Shared].Properties.ObjectPropertyContainerCollection(Of BacnetIPEmailRecipient))(Me, "EmailRecipients", New [Shared].Properties.ObjectPropertyContainerCollection(Of BacnetIPEmailRecipient)))
 
       '   Move the 'Tags' property in the second last position to match the Audit.
-      Me.Properties.MoveItemToIndex(Me.TagsProperty, Me.Properties.Count - 2)
+      Me.Properties.MoveItemToIndex(Me.Tags, Me.Properties.Count - 2)
 
       ' Every transition requires acknowledgement unless changed.
       Me.AckRequired.Value.ToOffNormal.Value = True

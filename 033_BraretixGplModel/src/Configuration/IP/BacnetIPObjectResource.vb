@@ -132,7 +132,7 @@ Namespace Configuration.IP
         <DisplayName("")>
         <MergableProperty(False)>
         <ManageableCollectionAttribute(True, RequestAddableContentTypeMethodName:="RequestTagsAddableContentTypes")>
-        Public Overridable ReadOnly Property TagsProperty As GenericProperty(Of ObjectPropertyContainerCollection(Of TagComponent)) Implements ITaggablePropertyContainer.TagsProperty
+        Public Overridable ReadOnly Property Tags As GenericProperty(Of ObjectPropertyContainerCollection(Of TagComponent)) Implements ITaggablePropertyContainer.TagsProperty
             Get
                 Return Properties("Tags")
             End Get

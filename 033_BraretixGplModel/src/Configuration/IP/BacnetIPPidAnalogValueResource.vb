@@ -109,7 +109,7 @@ Namespace Configuration.IP
 
             ' Places the tags property second to last in the property list, after the properties
             ' added above.
-            Me.Properties.MoveItemToIndex(Me.TagsProperty, Me.Properties.Count - 2)
+            Me.Properties.MoveItemToIndex(Me.Tags, Me.Properties.Count - 2)
             Me.BroadcastMode.AddAttribute(New BrowsableAttribute(False))
 
             ' The COV increment's base units come only from ObjectUnit, which is handled in

@@ -425,7 +425,7 @@ Public Class BacnetIPPidResource
                                                                                           End Function))
 
         ' Places the tags property just ahead of the trend-log image, which was added last.
-        Properties.MoveItemToIndex(Me.TagsProperty, Properties.IndexOf(ReportableTrendLogImage) - 1)
+        Properties.MoveItemToIndex(Me.Tags, Properties.IndexOf(ReportableTrendLogImage) - 1)
 
         'Do not make the conversion when units change.
         CovMinSendTime.FreezeUnits = True

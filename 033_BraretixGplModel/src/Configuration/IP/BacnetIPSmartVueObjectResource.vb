@@ -304,7 +304,7 @@ Namespace Configuration.IP
 
 
             ' Move the tags next to the alarm stuff.
-            Properties.MoveItemToIndex(TagsProperty, Properties.IndexOf(AlarmProperty) - 1)
+            Properties.MoveItemToIndex(Tags, Properties.IndexOf(AlarmProperty) - 1)
 
             ' Note: AlarmProperty has to be initialized here because Alarm class requires resource property and they
             ' must be set, and initialized in the same place.

@@ -334,7 +334,7 @@ Namespace Configuration.IP
 
             ' Places Tags relative to the alarm entry. This relies on Alarm having been added
             ' above, otherwise IndexOf would not find it.
-            Properties.MoveItemToIndex(TagsProperty, Properties.IndexOf(AlarmProperty) - 1)
+            Properties.MoveItemToIndex(Tags, Properties.IndexOf(AlarmProperty) - 1)
 
             ' Set the parent resource of the alarm property
             AlarmProperty.Value.SetResource(Me)

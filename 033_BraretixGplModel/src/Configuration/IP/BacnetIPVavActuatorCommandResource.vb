@@ -246,7 +246,7 @@ Namespace Configuration.IP
             Properties.Add(New GenericProperty(Of BacnetIPAlarm)(Me, "Alarm", New BacnetIPAnalogAlarm()))
 
             ' Alarm must already be added, because Tags is placed relative to Alarm's index.
-            Properties.MoveItemToIndex(TagsProperty, Properties.IndexOf(AlarmProperty) - 1)
+            Properties.MoveItemToIndex(Tags, Properties.IndexOf(AlarmProperty) - 1)
 
             ' Set default display name
             ObjectName.Value = "VAV Actuator Command"

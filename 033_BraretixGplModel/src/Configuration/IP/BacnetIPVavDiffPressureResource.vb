@@ -265,7 +265,7 @@ Namespace Configuration.IP
             Properties.Add(New GenericProperty(Of BacnetIPAlarm)(Me, "Alarm", New BacnetIPAnalogAlarm()))
             ' This must run after the alarm is added, because the target index is taken from the
             ' alarm's position. If the alarm sits at index 8, Tags is moved to index 7.
-            Properties.MoveItemToIndex(TagsProperty, Properties.IndexOf(AlarmProperty) - 1)
+            Properties.MoveItemToIndex(Tags, Properties.IndexOf(AlarmProperty) - 1)
 
             ObjectName.Value = "VAV Differential Pressure"
             ObjectName.Save()

@@ -112,7 +112,7 @@ Namespace Configuration.IP
     <DisplayName("")>
     <MergableProperty(False)>
     <[Shared].Properties.ManageableCollection(True, RequestAddableContentTypeMethodName:="RequestTagsAddableContentTypes")>
-    Public Overridable ReadOnly Property TagsProperty() As [Shared].Properties.GenericProperty(Of [Shared].Properties.ObjectPropertyContainerCollection(Of TagComponent)) Implements ITaggablePropertyContainer.TagsProperty
+    Public Overridable ReadOnly Property Tags() As [Shared].Properties.GenericProperty(Of [Shared].Properties.ObjectPropertyContainerCollection(Of TagComponent)) Implements ITaggablePropertyContainer.TagsProperty
       Get
         Return Properties("Tags")
       End Get
