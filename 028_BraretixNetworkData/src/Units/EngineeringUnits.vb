@@ -62,6 +62,7 @@ Namespace Units
         Millibar = 134
         Milliseconds = 159
         KilogramsPerCubicMeter = 186
+        Ph = 234
         PoundsMassPerCubicFoot = 50000
 
         ' Names other parts use for the same units (a temperature difference in °C equals one in K).

@@ -396,7 +396,7 @@ Public Class IP2ControlNumericVariableResource
         Dim requestCreationInfo = request.GetCreationInfo(Me)
         'add body to request info
         requestCreationInfo.Body = New SimpleBodyCreationInfo(body.ToString,
-                                                              BodyType.JSON)
+                                                              BodyType.JsonString)
 
         Dim requestObject = GenericRequestFactory.CreateRequest(requestCreationInfo)
 
@@ -417,7 +417,7 @@ Public Class IP2ControlNumericVariableResource
             Try
                 Me.Project.DevicePlatform.Device.GetService(Of IRestCommunicationService).SendRequest(requestObject)
                 requestSent = False
-            Catch ex As RestRequestException When ex.Response.StatusCode = Net.HttpStatusCode.NotFound
+            Catch ex As RestRequestException When ex.Response.StatusCode = System.Net.HttpStatusCode.NotFound
                 If retryAllowed Then
                     Me.ConfigureDevice(Me.Project.DevicePlatform)
                     ' Cleared after the first reconfigure, so the device is configured at most

@@ -152,7 +152,7 @@ Namespace Configuration.IP2
       Dim enumMembers As New List(Of [Shared].Properties.PropertyEnumMember)
 
       Dim definitions As IP2InternalSensorDefinitionInfoCollection = IP2InternalSensorsManager.GetSupportedDefintitions(CType(DevicePlatform, IP2Platform))
-      For Each definition In definitions
+      For Each definition As IIP2InternalSensorDefinitionInfo In definitions
         ' These id and name pairs fill the "Model type" list through
         ' CustomEnumProvider("OnQueryDefinitions").
         enumMembers.Add(New [Shared].Properties.PropertyEnumMember(definition.Id, definition.Name))

@@ -323,7 +323,7 @@ Namespace Configuration.IP2
             writerResolver.RegisterObjectWriter(Me.GetType(), GetType(IP2LcdScreenResourceFileJsonWriter))
             ' Encoding.UTF8.GetBytes writes no byte-order mark, so the file starts directly with
             ' the JSON text.
-            Return Text.Encoding.UTF8.GetBytes(ObjectJsonHelper.WriteToJson(Me, writerResolver))
+            Return System.Text.Encoding.UTF8.GetBytes(ObjectJsonHelper.WriteToJson(Me, writerResolver))
         End Function
 
         Public Overloads Function GetLanguageFilePath(language As LcdScreenLanguageInfo) As String
@@ -333,7 +333,7 @@ Namespace Configuration.IP2
         End Function
 
         Private Function GetLanguageFileData(language As LcdScreenLanguageInfo) As Byte()
-            Return Text.Encoding.UTF8.GetBytes(LcdScreenLanguageHelper.GetLcdScreenLanguageXmlContent(language.DisplayName.Value, Me.LanguageFilters(), True))
+            Return System.Text.Encoding.UTF8.GetBytes(LcdScreenLanguageHelper.GetLcdScreenLanguageXmlContent(language.DisplayName.Value, Me.LanguageFilters(), True))
         End Function
 
         Public Function GetAboutImageFilePath() As String

@@ -226,7 +226,7 @@ Namespace Configuration.IP2
             End If
 
             If info.SetupMethod IsNot Nothing Then
-                info.SetupMethod(binding)
+                info.SetupMethod.Invoke(binding)
             End If
         End Sub
 

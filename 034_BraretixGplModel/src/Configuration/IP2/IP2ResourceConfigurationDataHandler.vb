@@ -571,10 +571,10 @@ Namespace Configuration.IP2
                         ' body, leave the collection empty.
                         Select Case simpleData.Encoding
 
-                            Case BodyType.Xml
+                            Case BodyType.XmlString
                                 configData.Data.Add(New XmlResourceConfigurationData(data) With {.Context = FormatConfigurationContextFromWriteRequest(writeRequest)})
 
-                            Case BodyType.Json
+                            Case BodyType.JsonString
                                 configData.Data.Add(New JsonResourceConfigurationData(data) With {.Context = FormatConfigurationContextFromWriteRequest(writeRequest)})
 
                             Case Else

@@ -296,7 +296,7 @@ Public Class IP2Platform
 
             Dim connectionService As IConnectionService = Device.GetService(Of IConnectionService)()
             Dim databaseDeviceInformationService As IDatabaseDeviceInformationService = Device.GetService(Of IDatabaseDeviceInformationService)()
-            Dim restDeviceInformationService As RestDeviceInformationService = Device.GetService(Of RestDeviceInformationService)()
+            Dim restDeviceInformationService As V2.IP.RestDeviceInformationService = Device.GetService(Of V2.IP.RestDeviceInformationService)()
 
             ' RefreshState is very slow so we throttle it
             If DateTime.Now.Subtract(m_DateOfLastStateRefresh).TotalMilliseconds > DeviceStateRefreshThrottleInterval Then
@@ -307,7 +307,7 @@ Public Class IP2Platform
                         ' Release previous task if completed
                         m_CurrentRefreshStateTask.Dispose()
                     End If
-                    m_CurrentRefreshStateTask = Task.Run(Sub()
+                    m_CurrentRefreshStateTask = Threading.Tasks.Task.Run(Sub()
                                                              ' The database service is refreshed first. The
                                                              ' slower REST state refresh is skipped while the
                                                              ' database reports the device offline, but still
@@ -347,10 +347,10 @@ Public Class IP2Platform
     ''' Online state.
     ''' </summary>
     Public Overrides Function IsDeviceCurrentlyOnline() As Boolean
-        Dim restDeviceInformationService As RestDeviceInformationService = Device.GetService(Of RestDeviceInformationService)()
+        Dim restDeviceInformationService As V2.IP.RestDeviceInformationService = Device.GetService(Of V2.IP.RestDeviceInformationService)()
         If restDeviceInformationService IsNot Nothing Then
             restDeviceInformationService.RefreshState()
-            Return restDeviceInformationService.State = RestDeviceStatus.Online
+            Return restDeviceInformationService.State = RestDeviceStatus.Operational
         Else
             Return False
         End If

@@ -190,7 +190,7 @@ Namespace Platforms.IP2
             Dim creationInfo = programComponent.GetCreationInfo(Me)
             ' The body is built when the requests are provided, so the user and machine name are
             ' those of the process at that moment.
-            creationInfo.Body = New SimpleBodyCreationInfo(ToJson(), BodyType.StringBody)
+            creationInfo.Body = New SimpleBodyCreationInfo(ToJson(), BodyType.JsonString)
 
             ' Create the request.
             Dim context = New IP2ProgramConfigurationContext(Me)
@@ -216,7 +216,7 @@ Namespace Platforms.IP2
             ' Set the body of the request
             Dim creationInfo = programComponent.GetCreationInfo(Me)
             ' Reads send no body.
-            creationInfo.Body = New SimpleBodyCreationInfo(Nothing, BodyType.None)
+            creationInfo.Body = New SimpleBodyCreationInfo(Nothing, BodyType.NotDefined)
 
             ' Create the request.
             Dim context = New IP2ProgramConfigurationContext(Me)

@@ -37,7 +37,7 @@ Namespace Configuration.IP2.Resource.Extensions
             ' This overload always sends JSON through the default writer, whatever encoding the
             ' "Configuration"/"Write" request declares. The request is looked up by component name
             ' rather than from the resource object.
-            requestCreationInfo.Body = New SimpleBodyCreationInfo(ObjectJsonHelper.WriteToJson(thisResource), Braretix.Network.Data.Rest.Enumerations.BodyType.Json)
+            requestCreationInfo.Body = New SimpleBodyCreationInfo(ObjectJsonHelper.WriteToJson(thisResource), Braretix.Network.Data.Rest.Enumerations.BodyType.JsonString)
 
             ' Create the request context
             Dim requestContext As New IP2ResourceConfigurationContext(thisResource)
@@ -111,13 +111,13 @@ Namespace Configuration.IP2.Resource.Extensions
             ' encoding throws InvalidOperationException. A request that is missing returns Nothing
             ' earlier, but a request with an unsupported encoding fails loudly.
             Select Case writeRequestInfo.Encoding
-                Case Network.Data.Rest.Enumerations.BodyType.XmlObject
+                Case Network.Data.Rest.Enumerations.BodyType.EncodeObjectInXml
                     Return New SimpleBodyCreationInfo(ObjectXmlHelper.WriteToXml(objectToWrite, writerResolver),
-                                                      Network.Data.Rest.Enumerations.BodyType.Xml)
+                                                      Network.Data.Rest.Enumerations.BodyType.XmlString)
 
-                Case Network.Data.Rest.Enumerations.BodyType.JsonObject
+                Case Network.Data.Rest.Enumerations.BodyType.EncodeObjectInJson
                     Return New SimpleBodyCreationInfo(ObjectJsonHelper.WriteToJson(objectToWrite, writerResolver),
-                                                      Network.Data.Rest.Enumerations.BodyType.Json)
+                                                      Network.Data.Rest.Enumerations.BodyType.JsonString)
 
                 Case Else
                     Throw New InvalidOperationException($"{writeRequestInfo.Encoding} is not a supported encoding for resource configuration.")
@@ -495,6 +495,7 @@ Namespace Configuration.IP2.Resource.Extensions
             Return GetEncodedKey(GetComponentKey(resource))
         End Function
 
+        <Extension()>
         Public Function GetEncodedKey(ByVal key As String) As String
 
             ' The key is escaped for use inside a URI segment. For example, "Room 1/A" becomes
