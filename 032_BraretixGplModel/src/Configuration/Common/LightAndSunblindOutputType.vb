@@ -28,5 +28,8 @@ Namespace Configuration.Common
 
         <Description("Light Dimming PWM")>
         PWM = 8
+
+        <Description("All")>
+        All = 9
     End Enum
 End Namespace

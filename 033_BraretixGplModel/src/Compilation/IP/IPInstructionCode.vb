@@ -145,5 +145,8 @@ Namespace Compilation.IP
         <InstructionTextAttribute("LOADCFG"), InstructionStackModifierAttribute(0, 0, 255, True)> LoadDynamicConfig = 78
 
         <InstructionTextAttribute("WEATHER"), InstructionStackModifierAttribute(0)> Weather = 79 ' 1 param - 1 result
+
+        <InstructionTextAttribute("RDRESPROP"), InstructionStackModifierAttribute(0)> ReadResourceProperty = 83 ' 1 param (resource index) - 1 result
+        <InstructionTextAttribute("WRRESPROP"), InstructionStackModifierAttribute(-2)> WriteResourceProperty = 84 ' 2 params (value, resource index) - no result
     End Enum
 End Namespace

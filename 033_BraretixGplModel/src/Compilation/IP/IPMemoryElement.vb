@@ -275,5 +275,23 @@ Namespace Compilation.IP
         OpenADRTriggerBroadcast = 256
         OpenADREventAlgorithmInhibit = 257
         OpenADRUpdateReceived = 279
+
+        ''' <summary>
+        ''' The names the IP2 compiler writes its elements under. On an IP2 controller 280 to 288 hold the
+        ''' alarm limits of the hardware inputs, hardware outputs and analog values, 305 and 306 the LED
+        ''' lights, 48 the control numeric variables (the numbers of IP2MemoryElement).
+        ''' </summary>
+        AlarmHighLimitToPiFactor = 280
+        AlarmLowLimitToPiFactor = 281
+        AlarmDeadbandToPiFactor = 282
+        AlarmHighLimitToFanSpeedDigit = 283
+        AlarmLowLimitToFanSpeedDigit = 284
+        AlarmDeadbandToFanSpeedDigit = 285
+        AlarmHighLimitToFloat1 = 286
+        AlarmLowLimitToFloat1 = 287
+        AlarmDeadbandToFloat1 = 288
+        LedLightsIndexToScene = 305
+        LedLightsIndexToBrightness = 306
+        ControlNumericVariable = 48
     End Enum
 End Namespace

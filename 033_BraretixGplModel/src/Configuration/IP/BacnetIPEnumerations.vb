@@ -13,6 +13,7 @@ Namespace Configuration.IP
         <Description("Analog 0 - 20 mA")> Analog0To20Milliamps
         <Description("Floating")> Floating
         <Description("Toggle On/Off Impulse")> ToggleOnOffImpulse
+        <Description("Not Available")> NotAvailable
     End Enum
 
     ''' <summary>
@@ -27,6 +28,20 @@ Namespace Configuration.IP
         <Description("Remote Object")> RemoteObject
         <Description("Read Write Remote Property")> ReadWriteRemoteProperty
         <Description("Read Write Local Property")> ReadWriteLocalProperty
+        <Description("From Remote Device")> FromRemoteDevice
+        <Description("To Remote Object")> ToRemoteObject
+        <Description("From Local Object")> FromLocalObject
+        <Description("Use Current Priority 1 And Flags 1")> UseCurrentPriority1AndFlags1
+        <Description("Use Current Priority N+1 And Flags 1")> UseCurrentPriorityN1AndFlags1
+        <Description("Use Current Flags 1")> UseCurrentFlags1
+        <Description("Respect Origin Priority And Flags")> RespectOriginPriorityAndFlags
+        <Description("Monitor Property")> MonitorProperty
+        <Description("Read")> Read
+        <Description("Write")> Write
+        <Description("Change Of Value")> ChangeOfValue
+        <Description("Change Of State")> ChangeOfState
+        <Description("Change Of String")> ChangeOfString
+        <Description("Change Of Bit String")> ChangeOfBitString
     End Enum
 
     ''' <summary>
@@ -36,6 +51,7 @@ Namespace Configuration.IP
         <Description("Poll")> Poll
         <Description("Subscribe COV")> SubscribeCOV
         <Description("Receive Broadcast")> ReceiveBroadcast
+        <Description("Secure Session COV Subscription")> SecureSessionCovSubscription
     End Enum
 
     ''' <summary>

@@ -18,5 +18,8 @@ Namespace Configuration.IP
 		<Description("RTD & Thermistors"), MemberOrder(500)> Thermistor = 5
 		<Description("Setpoint Offset"), MemberOrder(600)> SetpointOffset = 6
 		<Description("Pulse"), MemberOrder(400)> Pulse = 7
+		<Description("Short Timer"), MemberOrder(410)> ShortTimer = 8
+		<Description("Long Timer"), MemberOrder(420)> LongTimer = 9
+		<Description("Current Loop"), MemberOrder(250)> CurrentLoop = 10
 	End Enum
 End Namespace

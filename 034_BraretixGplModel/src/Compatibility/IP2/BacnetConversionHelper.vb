@@ -155,7 +155,7 @@ Namespace Compatibility.IP2
 							toResource.MaxReceiveTime.Value = fromResource.MaxReceiveTime.Value
 							toResource.PollInterval.Value = fromResource.UpdateInterval.Value
 							Exit Select
-						Case BacnetIPNetworkValueReadMethod.Auto
+						Case BacnetIPNetworkValueReadMethod.ReceiveBroadcast
 							toResource.MaxReceiveTime.Value = fromResource.MaxReceiveTime.Value
 							toResource.PollInterval.Value = fromResource.UpdateInterval.Value
 							Exit Select
@@ -295,7 +295,7 @@ Namespace Compatibility.IP2
 							toResource.MaxReceiveTime.Value = fromResource.MaxReceiveTime.Value
 							toResource.UpdateInterval.Value = fromResource.PollInterval.Value
 							Exit Select
-						Case BacnetIPNetworkValueReadMethod.Auto
+						Case BacnetIPNetworkValueReadMethod.ReceiveBroadcast
 							toResource.MaxReceiveTime.Value = fromResource.MaxReceiveTime.Value
 							toResource.UpdateInterval.Value = fromResource.PollInterval.Value
 							Exit Select

@@ -159,7 +159,7 @@ Namespace Compatibility.IP2
 
             Dim modules As New List(Of BacnetIPLightAndSunblindModuleResource)()
 
-            For Each resource In resources
+            For Each resource As ResourceUsageInfo In resources
 
                 Dim lightAndSunblindModule = CType(resource, BacnetIPLightAndSunblindModuleResource)
 
@@ -298,7 +298,7 @@ Namespace Compatibility.IP2
 
             Dim modules As New List(Of IP2BacnetLightAndSunblindModuleResource)()
 
-            For Each resource In resources
+            For Each resource As ResourceUsageInfo In resources
 
                 Dim lightAndSunblindModule = CType(resource, IP2BacnetLightAndSunblindModuleResource)
 

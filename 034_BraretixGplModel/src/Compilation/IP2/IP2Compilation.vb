@@ -258,7 +258,7 @@ Namespace Compilation.IP2
                         Case port Is timer.ResetInput
                             MyBase.Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushData, "Push " & timer.Index & " to specify the index of the timer to set.",
                     {New IPDataParameter(timer.Index)}))
-                            MyBase.Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.SetTimer, "Set value of timer #" & timer.Index))
+                            MyBase.Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.SetTimerValue, "Set value of timer #" & timer.Index))
 
 
                         ' The Input port enables the timer through property 56. Output reads the
@@ -710,9 +710,9 @@ Namespace Compilation.IP2
                                     {New LiteralParameter(160, 2)}))
                         MyBase.Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushData, "Push " & IP2MultiSensor.StatusFlagsBitNumberFault & " to specify the number of bits to shift.",
                                     {New IPDataParameter(IP2MultiSensor.StatusFlagsBitNumberFault)}))
-                        MyBase.Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.BinaryRightShift, "Shift the flags to read the Fault"))
+                        MyBase.Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.BitShiftRight, "Shift the flags to read the Fault"))
                         MyBase.Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushData, "Push 1 to mask the bit.", {New IPDataParameter(1)}))
-                        MyBase.Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.BinaryAnd, "Mask the bit."))
+                        MyBase.Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.BitwiseAnd, "Mask the bit."))
 
                     ' Out-of-service reads the same flags property as Fault and isolates a
                     ' different bit with the same shift-and-mask sequence.
@@ -724,9 +724,9 @@ Namespace Compilation.IP2
                             {New LiteralParameter(160, 2)}))
                         MyBase.Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushData, "Push " & IP2MultiSensor.StatusFlagsBitNumberOutOfService & " to specify the number of bits to shift.",
                             {New IPDataParameter(IP2MultiSensor.StatusFlagsBitNumberOutOfService)}))
-                        MyBase.Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.BinaryRightShift, "Shift the flags to read the OutOfService"))
+                        MyBase.Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.BitShiftRight, "Shift the flags to read the OutOfService"))
                         MyBase.Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushData, "Push 1 to mask the bit.", {New IPDataParameter(1)}))
-                        MyBase.Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.BinaryAnd, "Mask the bit."))
+                        MyBase.Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.BitwiseAnd, "Mask the bit."))
 
                 End Select
             End If

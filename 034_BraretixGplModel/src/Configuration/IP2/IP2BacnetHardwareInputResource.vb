@@ -367,11 +367,11 @@ Namespace Configuration.IP2
     Private Function GetFormatParameterObjectType() As String
       Dim objectTypeString As String
       Select Case Me.ObjectType
-        Case Network.Data.Bacnet.ObjectType.BINARY_INPUT
+        Case Network.Data.Bacnet.ObjectType.BinaryInput
           objectTypeString = "binary-inputs"
-        Case Network.Data.Bacnet.ObjectType.ANALOG_INPUT
+        Case Network.Data.Bacnet.ObjectType.AnalogInput
           objectTypeString = "analog-inputs"
-        Case Network.Data.Bacnet.ObjectType.MULTI_STATE_INPUT
+        Case Network.Data.Bacnet.ObjectType.MultiStateInput
           objectTypeString = "multi-state-inputs"
         Case Else
           ' Any other object type throws here, and the exception also surfaces through

@@ -341,14 +341,14 @@ Namespace Configuration.IP2
             Return DeviceTemplates.DeviceRestComponent.MakeAbsoluteUri(
                 DeviceTemplates.DeviceRestComponent.FormatParameters(
                     DeviceTemplates.DeviceRestComponent.GetComponentRequestFromObject(Me.DevicePlatform, Me, "WriteBacnet").Uri,
-                    Me.FormatParameters))
+                    Me.IComponentFormatParameterProvider_FormatParameters))
         End Function
 
         Private Function GetHardwareIOBindingPath() As String
             Return DeviceTemplates.DeviceRestComponent.MakeAbsoluteUri(
                 DeviceTemplates.DeviceRestComponent.FormatParameters(
                     DeviceTemplates.DeviceRestComponent.GetComponentRequestFromObject(Me.DevicePlatform, Me, "WriteHardwareIO").Uri,
-                    Me.FormatParameters))
+                    Me.IComponentFormatParameterProvider_FormatParameters))
         End Function
 
         ''' <summary>

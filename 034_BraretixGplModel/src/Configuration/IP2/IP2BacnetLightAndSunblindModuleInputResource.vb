@@ -297,7 +297,7 @@ Namespace Configuration.IP2
       ' Only multi-state inputs are supported. Any other type throws, and so does FormatParameters
       ' and every binding path built from it.
       Select Case ObjectType
-        Case Network.Data.Bacnet.ObjectType.OBJECT_MULTI_STATE_INPUT
+        Case Network.Data.Bacnet.ObjectType.MultiStateInput
           Return "multi-state-inputs"
         Case Else
           Throw New InvalidOperationException($"Unsupported {NameOf(ObjectType)}: {ObjectType}")

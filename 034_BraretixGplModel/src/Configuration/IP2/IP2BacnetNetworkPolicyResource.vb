@@ -410,7 +410,7 @@ Namespace Configuration.IP2
             If ReadMethod.Value = BacnetIPNetworkValueReadMethod.SubscribeCOV Then
                 ConfirmedCov.AddAttribute(New OperationalAttribute(True))
             Else
-                ConfirmedCov.AddAttribute(New OperationalAttribute(False, PropertyOperationState.NotApplicable))
+                ConfirmedCov.AddAttribute(New OperationalAttribute(False, PropertyOperationState.Meaningless))
             End If
         End Sub
 
@@ -418,7 +418,7 @@ Namespace Configuration.IP2
             If ReadMethod.Value = BacnetIPNetworkValueReadMethod.SubscribeCOV Then
                 CovSubscriptionTime.AddAttribute(New OperationalAttribute(True))
             Else
-                CovSubscriptionTime.AddAttribute(New OperationalAttribute(False, PropertyOperationState.NotApplicable))
+                CovSubscriptionTime.AddAttribute(New OperationalAttribute(False, PropertyOperationState.Meaningless))
             End If
         End Sub
 
@@ -436,7 +436,7 @@ Namespace Configuration.IP2
             If ReadMethod.Value = BacnetIPNetworkValueReadMethod.SubscribeCOV OrElse ReadMethod.Value = BacnetIPNetworkValueReadMethod.SecureSessionCovSubscription Then
                 MaxReceiveTime.AddAttribute(New OperationalAttribute(True))
             Else
-                MaxReceiveTime.AddAttribute(New OperationalAttribute(False, PropertyOperationState.NotApplicable))
+                MaxReceiveTime.AddAttribute(New OperationalAttribute(False, PropertyOperationState.Meaningless))
             End If
         End Sub
 

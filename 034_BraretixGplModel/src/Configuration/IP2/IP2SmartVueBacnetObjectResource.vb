@@ -354,7 +354,7 @@ Namespace Configuration.IP2
         ''' </summary>
         Private Function GetFormatParameterInputType() As String
             Select Case InputType.Value
-                Case Common.SmartVueInputType.Temperature
+                Case Common.SmartVueInputType.SpaceTemp
                     Return "sensor-temperature"
                 Case Common.SmartVueInputType.Humidity
                     Return "sensor-humidity"

@@ -250,16 +250,16 @@ Namespace Configuration.IP2
 
         Private Function GetSmartVueRegisterIndex(register As Common.SmartVueRegister) As Integer
             Select Case register.Section
-                Case Common.SmartVueRegisterSection.Default
+                Case Common.SmartVueRegisterSection.DefaultRegisters
                     ' Register indices are 1-based positions within the register's own section
                     ' list, e.g. the third entry of StandardRegisters gives 3. A register missing
                     ' from its list gets IndexOf -1, which becomes 0.
                     Return Me.Config.SceneManager.DefaultRegisters.IndexOf(register) + 1
-                Case Common.SmartVueRegisterSection.Standard
+                Case Common.SmartVueRegisterSection.StandardRegisters
                     Return Me.Config.SceneManager.StandardRegisters.IndexOf(register) + 1
-                Case Common.SmartVueRegisterSection.Shared
+                Case Common.SmartVueRegisterSection.SharedRegisters
                     Return Me.Config.SceneManager.SharedRegisters.IndexOf(register) + 1
-                Case Common.SmartVueRegisterSection.Constant
+                Case Common.SmartVueRegisterSection.ConstantRegisters
                     Return Me.Config.SceneManager.ConstantRegisters.IndexOf(register) + 1
                 Case Else
                     ' Any section other than the four handled here is rejected, so no binding path

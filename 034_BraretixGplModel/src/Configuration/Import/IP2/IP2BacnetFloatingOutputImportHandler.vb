@@ -140,7 +140,7 @@ Namespace Configuration.Import.IP2
 
       Dim requestFormatParams As Dictionary(Of String, ComponentFormatParameter) = Me.GetRequestFormatParameters(requestName)
       requestFormatParams.Add("floatingId", New ComponentFormatParameter(CStr(DirectCast(importInfo, NumberBasedResourceImportInfo).Number)))
-      Dim request As DeviceRestRequest = DeviceRestComponent.GetComponentRequestFromName(DirectCast(Me.Project.DevicePlatform, IP2Platform), "BacnetHardwareOutputFloating", requestName)
+      Dim request As DeviceRestComponentRequestInfo = DeviceRestComponent.GetComponentRequestFromName(DirectCast(Me.Project.DevicePlatform, IP2Platform), "BacnetHardwareOutputFloating", requestName)
 
       Return DeviceRestComponent.MakeAbsoluteUri(DeviceRestComponent.FormatParameters(request.Uri, requestFormatParams))
     End Function

@@ -109,7 +109,7 @@ Namespace Configuration.Import.IP2
 
       Dim requestFormatParams As Dictionary(Of String, ComponentFormatParameter) = Me.GetRequestFormatParameters(requestName)
       requestFormatParams.Add("hardwareId", New ComponentFormatParameter(CStr(DirectCast(importInfo, NumberBasedResourceImportInfo).Number)))
-      Dim request As DeviceRestRequest = DeviceRestComponent.GetComponentRequestFromName(DirectCast(Me.Project.DevicePlatform, IP2Platform), "BacnetHardwareInput", requestName)
+      Dim request As DeviceRestComponentRequestInfo = DeviceRestComponent.GetComponentRequestFromName(DirectCast(Me.Project.DevicePlatform, IP2Platform), "BacnetHardwareInput", requestName)
 
       Return DeviceRestComponent.MakeAbsoluteUri(DeviceRestComponent.FormatParameters(request.Uri, requestFormatParams))
     End Function

@@ -211,7 +211,7 @@ Namespace Shapes.Blocks.IP2
           Dim sensor = definition.Sensors.GetSensorFromName(link.Name)
           ' Only real-valued sensors with an SI or US unit are reformatted. Enumerations, unitless
           ' values and ports with no matching sensor name keep their current format.
-          If sensor IsNot Nothing AndAlso sensor.DataType = GeneralEnumerationDataType.Real AndAlso (sensor.SiUnit <> Network.Data.Units.EngineeringUnits.NoUnits OrElse sensor.UsUnit <> Network.Data.Units.EngineeringUnits.NoUnits) Then
+          If sensor IsNot Nothing AndAlso sensor.DataType = Configuration.IP2.IP2InternalSensorDataType.Numeric AndAlso (sensor.SiUnit <> Network.Data.Units.EngineeringUnits.NoUnits OrElse sensor.UsUnit <> Network.Data.Units.EngineeringUnits.NoUnits) Then
             link.Format = sensor.GetPortFormat(Me.Project)
           End If
         Next

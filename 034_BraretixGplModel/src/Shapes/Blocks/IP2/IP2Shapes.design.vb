@@ -144,9 +144,9 @@ Public Class IP2BacnetAnalogValue
     ''' are fetched by name. The ports are added first, and only then can the accessors hide them.
     ''' </summary>
     Protected Overrides Sub CreateAlarmInputPorts()
-        Me.InputPorts.Add(New InputPort(Me, "AlarmHighLimit", Types.TypeModel.PortType.[Property], False, 6))
-        Me.InputPorts.Add(New InputPort(Me, "AlarmLowLimit", Types.TypeModel.PortType.[Property], False, 7))
-        Me.InputPorts.Add(New InputPort(Me, "AlarmDeadband", Types.TypeModel.PortType.[Property], False, 8))
+        Me.InputPorts.Add(New InputPort(Me, "AlarmHighLimit", PortType.[Property], False, 6))
+        Me.InputPorts.Add(New InputPort(Me, "AlarmLowLimit", PortType.[Property], False, 7))
+        Me.InputPorts.Add(New InputPort(Me, "AlarmDeadband", PortType.[Property], False, 8))
         Me.AlarmHighLimitInput.Visible = False
         Me.AlarmLowLimitInput.Visible = False
         Me.AlarmDeadbandInput.Visible = False
