@@ -75,6 +75,7 @@ Namespace Properties
 
         Public Property ElementsName() As String
         Public Property MaxCount() As Integer
+        Public Property MinCount() As Integer
         ''' <summary>
         ''' Creates a new instance of the attribute.
         ''' </summary>

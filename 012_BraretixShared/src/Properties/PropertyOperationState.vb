@@ -72,6 +72,16 @@ Namespace Properties
     Busy
     Designer
     Validity
+    ''' <summary>
+    ''' States the SmartSense model's resources name when they set a property's operational state.
+    ''' </summary>
+    Available
+    Deprecated
+    Access
+    Write
+    Offline
+    NotWritten
+    NotLicensedInDemoOrSS1Version
   End Enum
 #End Region
 

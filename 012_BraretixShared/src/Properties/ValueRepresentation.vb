@@ -66,6 +66,11 @@ Namespace Properties
     Strict
     DisplayName
     Unspecified
+    ''' <summary>
+    ''' Forms the SmartSense model's resources ask for; the writers treat them as the default form.
+    ''' </summary>
+    Index
+    Element
   End Enum
 End Namespace
 #End Region

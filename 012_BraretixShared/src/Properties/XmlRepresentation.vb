@@ -20,6 +20,14 @@ Public Enum XmlRepresentation
   Attribute = AsAttribute
   Element = AsElement
   InnerText
+    ''' <summary>
+    ''' The names the SmartSense parts use for AsElement and AsAttribute.
+    ''' </summary>
+  Value = AsElement
+  Content = AsElement
+  XmlAttributeMember = AsAttribute
+  XmlAttribute = AsAttribute
+  ElementValue = AsElement
 End Enum
 #End Region
 

@@ -213,5 +213,15 @@ Public Enum ResourceMode
     TestingConfiguration            = 54 * 2 ^ 11
     WithNetworkInputs               = 55 * 2 ^ 11
 
+    ''' <summary>
+    ''' Modes the SmartSense resources name. No file settles their values: they take the next
+    ''' multiples of 2 ^ 11.
+    ''' </summary>
+    SolidState                      = 56 * 2 ^ 11
+    OnlyOne                         = 57 * 2 ^ 11
+    ShownInBOM                      = 58 * 2 ^ 11
+    BacnetMstp                      = 59 * 2 ^ 11
+    Modbus                          = 60 * 2 ^ 11
+
 End Enum
 End Namespace

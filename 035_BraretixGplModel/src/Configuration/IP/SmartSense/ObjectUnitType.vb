@@ -22,7 +22,7 @@ Namespace Configuration.IP.SmartSense
             End Get
         End Property
 
-        <DisplayName("Limit enabled"), XmlElementName("RelativeLimitEnable"), ValueRepresentation(ValueRepresentation.Text), DefaultValue(False)>
+        <DisplayName("Limit enabled"), Braretix.Shared.Properties.XmlElementName("RelativeLimitEnable"), ValueRepresentation(ValueRepresentation.Text), DefaultValue(False)>
         Public ReadOnly Property LimitEnable As GenericProperty(Of Boolean)
             Get
                 Return CType(Me.Properties(NameOf(LimitEnable)), GenericProperty(Of Boolean))
@@ -192,7 +192,7 @@ Namespace Configuration.IP.SmartSense
             End Get
         End Property
 
-        <DisplayName("Limits enabled"), XmlElementName("LimitEnable"), GroupProperties(True)>
+        <DisplayName("Limits enabled"), Braretix.Shared.Properties.XmlElementName("LimitEnable"), GroupProperties(True)>
         Public ReadOnly Property LimitEnable As GenericProperty(Of BacnetIPLimitsProperty)
             Get
                 Return CType(Me.Properties(NameOf(LimitEnable)), GenericProperty(Of BacnetIPLimitsProperty))

@@ -87,7 +87,7 @@ Namespace Configuration.IP.SmartSense
         ''' <summary>
         ''' Gets the value manager of this resource.
         ''' </summary>
-        Public ReadOnly Property ValueManager As SmartSenseValueManager
+        Public ReadOnly Property ValueManager As SmartSenseValueManager Implements ISmartSenseValueManagerProvider.ValueManager
             Get
                 Return m_ValueManager
             End Get
@@ -367,7 +367,7 @@ Namespace Configuration.IP.SmartSense
         ''' True while GetConfigurationCrcData is writing this resource, so code run during the
         ''' write can tell the configuration pass from the compilable one.
         ''' </summary>
-        Public ReadOnly Property IsComputingConfigurationCrcData As Boolean
+        Public ReadOnly Property IsComputingConfigurationCrcData As Boolean Implements ISmartSenseConfigurationCrcDataProvider.IsComputingConfigurationCrcData
             Get
                 Return ConfigurationDataXmlWrittingMonitor.CurrentlyWithinScope
             End Get
@@ -382,7 +382,7 @@ Namespace Configuration.IP.SmartSense
         ''' True while GetCompilableCrcData is writing this resource; this is the counterpart of
         ''' IsComputingConfigurationCrcData.
         ''' </summary>
-        Public ReadOnly Property IsComputingCompilableCrcData As Boolean
+        Public ReadOnly Property IsComputingCompilableCrcData As Boolean Implements ISmartSenseCompilableCrcDataProvider.IsComputingCompilableCrcData
             Get
                 Return CompilableDataXmlWrittingMonitor.CurrentlyWithinScope
             End Get
@@ -800,7 +800,7 @@ Namespace Configuration.IP.SmartSense
         ''' IsComputingConfigurationCrcData is True only for the duration of the write. Disposing
         ''' the scope ends it even when the write throws.
         ''' </summary>
-        Public Function GetConfigurationCrcData() As String
+        Public Function GetConfigurationCrcData() As String Implements ISmartSenseConfigurationCrcDataProvider.GetConfigurationCrcData
             Using New Braretix.Shared.Runtime.ConcurrentExecutionScope(ConfigurationDataXmlWrittingMonitor)
                 Dim doc As New XmlDocument()
                 ObjectXmlHelper.WriteToXmlNode(Me, doc)
@@ -1182,7 +1182,7 @@ Namespace Configuration.IP.SmartSense
         ''' so AddRange changes no stored list. The base class has no indirect holders; subclasses
         ''' add them by overriding GetIndirectValueHolders.
         ''' </summary>
-        Public Function GetValueHolders(ByVal includeIndirect As Boolean) As List(Of SmartSenseValueHolder)
+        Public Function GetValueHolders(ByVal includeIndirect As Boolean) As List(Of SmartSenseValueHolder) Implements ISmartSenseValueHolderContainer.GetValueHolders
 
             ' Logically the papp itself cannot hold Value Holder properties. Its Remote Controls, Page Banks, .... can.
 

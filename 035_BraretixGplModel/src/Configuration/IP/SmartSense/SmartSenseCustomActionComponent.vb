@@ -441,7 +441,7 @@ Namespace Configuration.IP.SmartSense
 
   <Serializable(), ObjectXmlWriter(GetType(SmartSenseCustomActionHolderXmlWriter))>
   Public Class SmartSenseCustomActionHolder
-    Inherits Component
+    Inherits Braretix.Shared.Properties.Component
     Implements ISmartSenseCustomActionUser, ISmartSenseReferenceHolder
 
 #Region "Nested"

@@ -42,17 +42,17 @@ Namespace Configuration.IP.SmartSense
 
 #Region " Fields "
 
-    <XmlElementName("SmartSenseCommonResource")>
+    <Braretix.Shared.Serialization.XmlElementName("SmartSenseCommonResource")>
     Private m_CommonResource As SmartSenseCommonResource
 
     ''' <summary>
     ''' This is the allocation cursor. It is serialized, so after a load the search resumes where it
     ''' stopped instead of at 0.
     ''' </summary>
-    <XmlElementName("NextActionId")>
+    <Braretix.Shared.Serialization.XmlElementName("NextActionId")>
     Private m_NextActionId As Integer
 
-    <XmlElementName("SmartSenseCustomActions")>
+    <Braretix.Shared.Serialization.XmlElementName("SmartSenseCustomActions")>
     Private m_CustomActions As SmartSenseCustomActionCollection
 
     ''' <summary>

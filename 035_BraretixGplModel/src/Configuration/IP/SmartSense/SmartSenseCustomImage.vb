@@ -143,7 +143,7 @@ Public Class SmartSenseCustomImage
         prop.Save()
     End Sub 'DeserializeDataCrcProperty
 
-    Protected Overrides Sub OnDeserializationProcessCompleted(ByVal context As Serialization.DeserializationStreamingContext)
+    Protected Overrides Sub OnDeserializationProcessCompleted(ByVal context As Global.Braretix.Shared.Serialization.DeserializationStreamingContext)
     '------------------------------------------------------------------------ *'
         MyBase.OnDeserializationProcessCompleted(context)
 
@@ -287,7 +287,7 @@ Public Class SmartSenseCustomImage
     '* ================================================================== *'
     '* THIS IS REQUIRED FOR CONFIGURATION GENERATING AND DEVICE IMPORTATION
     '* WHEN SET TO -1 PROPERTY IS NOT WRITTEN IN CONFIG.XML
-    <Serialization.XmlElementName("IDX")> _
+    <Global.Braretix.Shared.Serialization.XmlElementName("IDX")> _
     Private m_Index As Int32
     '* ================================================================== *'
 

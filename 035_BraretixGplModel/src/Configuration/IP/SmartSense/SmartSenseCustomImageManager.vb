@@ -39,10 +39,10 @@ Namespace Configuration.IP.SmartSense
 
 #Region "Private members"
 
-        <XmlElementName("SmartSenseCommonResource")>
+        <Braretix.Shared.Serialization.XmlElementName("SmartSenseCommonResource")>
         Private m_CommonResource As SmartSenseCommonResource
 
-        <XmlElementName("SmartSenseCustomImages")>
+        <Braretix.Shared.Serialization.XmlElementName("SmartSenseCustomImages")>
         Private m_CustomImages As SmartSenseCustomImageCollection
 
         <NonSerialized()>

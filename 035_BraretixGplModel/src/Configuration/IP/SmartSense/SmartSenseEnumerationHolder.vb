@@ -10,7 +10,7 @@ Namespace Configuration.IP.SmartSense
     ''' </summary>
     <Serializable()>
     Public Class SmartSenseEnumerationHolder
-        Inherits Component
+        Inherits Braretix.Shared.Properties.Component
 
         <NonSerialized()>
         Private m_ManualChange As Boolean

@@ -12,7 +12,7 @@ Namespace Configuration.IP.SmartSense
     Public MustInherit Class SmartSenseGroup
         Inherits SmartSenseEntityOwnableComponent
 
-        <XmlElementName("GroupId")> Private m_GroupId As Integer
+        <Braretix.Shared.Serialization.XmlElementName("GroupId")> Private m_GroupId As Integer
         ''' <summary>
         ''' This re-entrancy guard is transient and is never serialized.
         ''' </summary>

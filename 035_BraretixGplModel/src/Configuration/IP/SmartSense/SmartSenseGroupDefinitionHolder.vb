@@ -10,7 +10,7 @@ Namespace Configuration.IP.SmartSense
     <Serializable()> _
     <Braretix.Shared.ObjectWrite.Xml.ObjectXmlWriterAttribute(GetType(SmartSenseGroupDefinitionHolderXmlWriter))> _
     Public Class SmartSenseGroupDefinitionHolder
-        Inherits Component
+        Inherits Braretix.Shared.Properties.Component
         Implements ISmartSenseGroupDefinitionUser
         Implements ISmartSenseReferenceHolder
 

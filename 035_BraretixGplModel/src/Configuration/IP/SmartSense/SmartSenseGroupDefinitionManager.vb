@@ -26,9 +26,9 @@ Public Class SmartSenseGroupDefinitionManager
 #End Region
 
 #Region " Serialized Fields "
-    <XmlElementName("SmartSenseCommonResource")> _
+    <Braretix.Shared.Serialization.XmlElementName("SmartSenseCommonResource")> _
     Private m_CommonResource As SmartSenseCommonResource
-    <XmlElementName("SmartSenseGroupDefinitions")> _
+    <Braretix.Shared.Serialization.XmlElementName("SmartSenseGroupDefinitions")> _
     Private m_GroupDefinitions As ObjectPropertyContainerCollection(Of SmartSenseGroupDefinition)
 #End Region
 

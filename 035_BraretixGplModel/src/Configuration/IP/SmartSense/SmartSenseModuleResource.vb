@@ -58,7 +58,7 @@ Namespace Configuration.IP.SmartSense
 
 #Region "Overrides"
 
-        Protected Overrides ReadOnly Property EntityName As String
+        Protected Overrides ReadOnly Property EntityName As String Implements ISmartSenseConfigurationResourceUser.Name
             Get
                 Return Me.ObjectName.Value
             End Get
@@ -242,8 +242,8 @@ Namespace Configuration.IP.SmartSense
         ''' <summary>
         ''' The SmartSense module configuration (cascaded index number).
         ''' </summary>
-        <EnumProvider("OnQuerySmartSenseConfiguration")>
-        Public ReadOnly Property Configuration As GenericProperty(Of Integer)
+        <CustomEnumProvider("OnQuerySmartSenseConfiguration")>
+        Public ReadOnly Property Configuration As GenericProperty(Of Integer) Implements ISmartSenseConfigurationResourceUser.Configuration
             Get
                 Return Me.Properties("Configuration")
             End Get
@@ -451,7 +451,7 @@ Namespace Configuration.IP.SmartSense
         ''' <summary>
         ''' Determines if this smart sense module is the internal module located on the device (minimum index).
         ''' </summary>
-        Public ReadOnly Property IsInternal() As Boolean Implements ISmartSenseResource.IsInternal
+        Public ReadOnly Property IsInternal() As Boolean
             Get
 
                 ' IsInternal is False whenever the platform is not an IP platform or has no
@@ -558,14 +558,13 @@ Namespace Configuration.IP.SmartSense
         ''' <summary>
         ''' Determines if the specified input type is supported by this module.
         ''' </summary>
-        Public Function SupportsInputType(ByVal inputType As SmartSenseInputType) As Boolean Implements ISmartSenseResource.SupportsInputType
+        Public Function SupportsInputType(ByVal inputType As SmartSenseInputType) As Boolean
             Return SmartSenseInputTypeHelper.GetSupportedSmartSenseInputTypes(Me.ModelType.Value).Contains(inputType)
         End Function
         ''' <summary>
         ''' Determines if the current module supports the provided internal value.
         ''' </summary>
-        Public Function SupportsInternalValue(ByVal internalValue As SmartSenseInternalValues) As Boolean _
-            Implements ISmartSenseResource.SupportsInternalValue
+        Public Function SupportsInternalValue(ByVal internalValue As SmartSenseInternalValues) As Boolean
             ' Only the attributes declared on the enum field of the current model type are looked
             ' at. A value is unsupported only when an attribute for it exists and says so. With no
             ' attribute, it counts as supported.
@@ -581,8 +580,7 @@ Namespace Configuration.IP.SmartSense
         ''' <summary>
         ''' Determines if the current module supports the provided system value.
         ''' </summary>
-        Public Function SupportsSystemValue(ByVal systemValue As SmartSenseSystemValues) As Boolean _
-            Implements ISmartSenseResource.SupportsSystemValue
+        Public Function SupportsSystemValue(ByVal systemValue As SmartSenseSystemValues) As Boolean
             ' Same rule as SupportsInternalValue: only an explicit attribute with IsSupported
             ' False makes a system value unsupported.
             Dim modelTypeName As String = [Enum].GetName(GetType(SmartSenseModelType), CInt(Me.ModelType.Value))
@@ -1191,7 +1189,7 @@ Namespace Configuration.IP.SmartSense
         ''' The XML is written inside the monitor scope, so IsComputingCompilableCrcData is True for
         ''' the whole write, and the scope is closed even if writing throws.
         ''' </summary>
-        Public Function GetCompilableCrcData() As String
+        Public Function GetCompilableCrcData() As String Implements ISmartSenseCompilableCrcDataProvider.GetCompilableCrcData
             Using scope As New ConcurrentExecutionScope(CompilableDataXmlWrittingMonitor)
                 Dim doc As XmlDocument = New XmlDocument
                 ObjectXmlHelper.WriteToXmlNode(Me, doc)

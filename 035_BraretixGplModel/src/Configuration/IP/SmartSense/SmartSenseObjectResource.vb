@@ -190,7 +190,7 @@ Namespace Configuration.IP.SmartSense
         <Category("Alarm")>
         <MergeInParent(True)>
         <XmlElementName("")>
-        Public ReadOnly Property AlarmProperty As GenericProperty(Of BacnetIPAlarm)
+        Public ReadOnly Property AlarmProperty As GenericProperty(Of BacnetIPAlarm) Implements IBacnetIPAlarmProvider.AlarmProperty
             Get
                 Return CType(Me.Properties("Alarm"), GenericProperty(Of BacnetIPAlarm))
             End Get

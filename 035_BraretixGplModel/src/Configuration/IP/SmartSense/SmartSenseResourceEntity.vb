@@ -42,6 +42,19 @@ Namespace Configuration.IP.SmartSense
             End Get
         End Property
 
+        ''' <summary>
+        ''' Gets the name the entity is known by; its owned objects are named after it.
+        ''' </summary>
+        Protected MustOverride ReadOnly Property EntityName As String
+
+        Private ReadOnly Property ISmartSenseEntity_Name As String Implements ISmartSenseEntity.Name
+            Get
+                Return Me.EntityName
+            End Get
+        End Property
+
+        Public MustOverride Function GetCommonResource() As SmartSenseCommonResource Implements ISmartSenseEntity.GetCommonResource
+
 #End Region
 
 #Region "Methods"

@@ -87,14 +87,14 @@ Namespace Configuration.IP.SmartSense
 
 #Region " Attributes "
 
-        <XmlElementName("SmartSenseCommonResource")> Private m_CommonResource As SmartSenseCommonResource
+        <Braretix.Shared.Serialization.XmlElementName("SmartSenseCommonResource")> Private m_CommonResource As SmartSenseCommonResource
         <NonSerialized> Private m_DataSourceResourceTypeManager As New SmartSenseDataSourceResourceTypeManager
         ''' <summary>
         ''' The allocation cursor is persisted, so allocation resumes after a reload where it left
         ''' off.
         ''' </summary>
-        <XmlElementName("NextValueIndex")> Private m_NextValueIndex As Integer
-        <XmlElementName("SmartSenseValues")> Private m_Values As ObjectPropertyContainerCollection(Of SmartSenseValue)
+        <Braretix.Shared.Serialization.XmlElementName("NextValueIndex")> Private m_NextValueIndex As Integer
+        <Braretix.Shared.Serialization.XmlElementName("SmartSenseValues")> Private m_Values As ObjectPropertyContainerCollection(Of SmartSenseValue)
         ''' <summary>
         ''' Guards only GetNextAvailableValueIndex.
         ''' </summary>

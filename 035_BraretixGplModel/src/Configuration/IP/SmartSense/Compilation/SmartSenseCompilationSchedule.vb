@@ -14,7 +14,7 @@ Namespace Configuration.IP.SmartSense.Compilation
     ''' </summary>
     <XmlElementName("Schedule")>
     <ObjectXmlWriter(GetType(SmartSenseCompilationScheduleXmlWriter))>
-    Public Class SmartSenseCompilationSchedule : Inherits Component
+    Public Class SmartSenseCompilationSchedule : Inherits Braretix.Shared.Properties.Component
 
 
 

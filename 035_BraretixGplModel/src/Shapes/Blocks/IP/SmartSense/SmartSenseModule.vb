@@ -710,7 +710,7 @@ Namespace Shapes.Blocks.IP.SmartSense
             End Set
         End Property
 
-        Public ReadOnly Property UseDynamicPortCreation As Boolean Implements ISelfResourceManageable.UseDynamicPortCreation
+        Public ReadOnly Property UseDynamicPortCreation As Boolean Implements IDynamicIOBlock.UseDynamicPortCreation
             Get
                 'This block overrides the 'static ports' of the module (ie, the two I/O ports) with some ports 
                 'that must be accessed by subblocks, therefore those ports must be "closed" when the block is 
