@@ -7,4 +7,9 @@ Public Enum MeasurementSystem
   US = 1
   ''' <summary> No system known, as for a block outside a project. </summary>
   Unknown = -1
+  ''' <summary> The names the SmartSense model uses for Metric and US. </summary>
+  SI = Metric
+  International = Metric
+  Imperial = US
+  ImperialUnits = US
 End Enum

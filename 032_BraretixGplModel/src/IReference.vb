@@ -137,6 +137,8 @@ Public Enum ReferenceAnalysisScope
 
    ''' <summary> The scan scope takes every reference found below the analyzed element (IP2 association handler). </summary>
    Descendants = 2
+   ''' <summary> The scope the SmartSense resources name. No file settles its value. </summary>
+   Project = 3
 End Enum
 
 ''' =======================================================================

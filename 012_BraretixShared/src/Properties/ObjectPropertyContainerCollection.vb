@@ -41,6 +41,24 @@ Namespace Properties
         ''' </summary>
         Public Property UniqueNameNumberSeparator As String = " "
 
+        <NonSerialized()>
+        Private m_Owner As Object
+        ''' <summary>
+        ''' Gets the object that holds this collection; the items are given it as their owner.
+        ''' </summary>
+        Public ReadOnly Property Owner As Object
+            Get
+                Return m_Owner
+            End Get
+        End Property
+
+        Public Sub SetOwner(ByVal owner As Object)
+            m_Owner = owner
+            For Each item As Component In Me.OfType(Of Component)()
+                item.SetOwner(owner)
+            Next
+        End Sub
+
 #End Region
 
 
@@ -151,6 +169,7 @@ Namespace Properties
             AddHandler value.PropertyValueChanging, AddressOf OnItemPropertyValueChanging
             AddHandler value.PropertyChanged, AddressOf OnItemPropertyChanged
             AddHandler value.PropertyChangeCancelled, AddressOf OnItemPropertyChangeCancelled
+            If m_Owner IsNot Nothing AndAlso TypeOf value Is Component Then CType(CObj(value), Component).SetOwner(m_Owner)
 
             MyBase.OnInserted(index, value)
         End Sub

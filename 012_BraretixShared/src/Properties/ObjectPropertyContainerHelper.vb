@@ -86,5 +86,45 @@ Namespace Properties
                 Next
             End If
         End Sub
+
+        ''' <summary>
+        ''' Gets the properties of a container whose value is of the given type. With recursive, the
+        ''' containers held by the properties (directly or in a collection) are searched too.
+        ''' </summary>
+        Public Shared Function GetContainerPropertiesOfValueType(ByVal container As IObjectPropertyContainer, ByVal valueType As Type, ByVal recursive As Boolean) As List(Of ObjectProperty)
+            Dim result As New List(Of ObjectProperty)
+            For Each prop As ObjectProperty In container.Properties
+                If valueType.IsInstanceOfType(prop.Value) Then
+                    result.Add(prop)
+                End If
+                If recursive Then
+                    For Each child As IObjectPropertyContainer In GetHeldContainers(prop.Value)
+                        result.AddRange(GetContainerPropertiesOfValueType(child, valueType, True))
+                    Next
+                End If
+            Next
+            Return result
+        End Function
+
+        ''' <summary>
+        ''' Gets the property values of a container that are of type T, searched the same way.
+        ''' </summary>
+        Public Shared Function GetContainersOfType(Of T)(ByVal container As IObjectPropertyContainer, ByVal recursive As Boolean) As IEnumerable(Of T)
+            Dim result As New List(Of T)
+            For Each prop As ObjectProperty In GetContainerPropertiesOfValueType(container, GetType(T), recursive)
+                result.Add(CType(prop.Value, T))
+            Next
+            Return result
+        End Function
+
+        Private Shared Function GetHeldContainers(ByVal value As Object) As List(Of IObjectPropertyContainer)
+            Dim result As New List(Of IObjectPropertyContainer)
+            If TypeOf value Is IObjectPropertyContainer Then
+                result.Add(CType(value, IObjectPropertyContainer))
+            ElseIf TypeOf value Is IEnumerable AndAlso Not TypeOf value Is String Then
+                result.AddRange(CType(value, IEnumerable).OfType(Of IObjectPropertyContainer)())
+            End If
+            Return result
+        End Function
     End Class
 End Namespace

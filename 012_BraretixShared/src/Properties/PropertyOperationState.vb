@@ -82,6 +82,7 @@ Namespace Properties
     Offline
     NotWritten
     NotLicensedInDemoOrSS1Version
+    Read
   End Enum
 #End Region
 

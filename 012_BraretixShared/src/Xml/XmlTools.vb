@@ -114,6 +114,31 @@ Namespace Xml
       Else : toNode.Attributes.Append(attRef)
       End If
     End Sub
+    ''' <summary>
+    ''' Moves an attribute of the node to the given position among its attributes. Nothing is done
+    ''' when the node has no such attribute.
+    ''' </summary>
+    Public Shared Sub MoveAttribute(ByVal attributeName As String, _
+                                    ByVal node As XmlNode, _
+                                    Optional ByVal index As Integer = 1)
+      Dim attRef As XmlAttribute = node.Attributes(attributeName)
+      If attRef Is Nothing Then Return
+      node.Attributes.Remove(attRef)
+      If index < node.Attributes.Count Then
+        node.Attributes.InsertBefore(attRef, node.Attributes(index))
+      Else : node.Attributes.Append(attRef)
+      End If
+    End Sub
+
+    ''' <summary>
+    ''' Imports the elements of an XML text under the given node. An empty text imports nothing.
+    ''' </summary>
+    Public Shared Sub ImportXmlIntoNode(ByVal xml As String, ByVal toNode As XmlNode)
+      If String.IsNullOrEmpty(xml) Then Return
+      Dim fragment As XmlDocumentFragment = toNode.OwnerDocument.CreateDocumentFragment()
+      fragment.InnerXml = xml
+      toNode.AppendChild(fragment)
+    End Sub
 #End Region
 
 #Region "Methods to handle element information in an Xml document"

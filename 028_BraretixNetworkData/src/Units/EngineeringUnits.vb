@@ -106,6 +106,24 @@ Namespace Units
         PascalUnit = 53
         LuxUnit = 37
         CO2Ppm = 96
+        ''' <summary>
+        ''' The names the SmartSense model uses for the same BACnet units.
+        ''' </summary>
+        UnitCelsius = 62
+        Celsius = 62
+        DEG_CELSIUS = 62
+        UnitFahrenheit = 64
+        Fahrenheit = 64
+        DEG_FAHRENHEIT = 64
+        UnitDeltaCelsius = 121
+        DegreeCelsiusDifference = 121
+        UnitDeltaFahrenheit = 120
+        DegreeFahrenheitDifference = 120
+        Degree = 90
+        PARTS_PER_MILLION = 96
+        CarbonDioxide = 96
+        Humidity = 29
+        IlluminanceInLux = 37
     End Enum
 
 End Namespace

@@ -12,5 +12,9 @@ Public Enum ResourceRelationshipType
     ''' <summary> No relationship: any relation of this type is allowed. </summary>
     None = -1
     AssociationRelation = Association
+    ''' <summary> The names the SmartSense resources use. </summary>
+    Normal = Association
+    Uses = Association
+    Strong = SingleOwnership
 End Enum
 End Namespace

@@ -7,6 +7,8 @@ Public Enum InstructionGenerationMode
     ''' </summary>
     ReadValue       = 2 ^ 0
     WriteValue      = 2 ^ 1
+    ''' <summary> The name the SmartSense compilation uses for WriteValue. </summary>
+    [Set]           = WriteValue
 
 End Enum
 End Namespace

@@ -22,5 +22,10 @@ Namespace Configuration.Common
         <Description("Enumerated")>
         <SupportsScheduleTypeCode("Enumerated")>
         Enumeration = 3
+        ''' <summary>
+        ''' Types the SmartSense schedules name. No file settles their values.
+        ''' </summary>
+        NotDefined = -1
+        Custom = 4
     End Enum
 End Namespace

@@ -15,6 +15,13 @@ Namespace Shapes.Blocks
     ''' </summary>
     Position = 64
     ''' <summary>
+    ''' Options the SmartSense module names. No file settles their values: they take the next bits.
+    ''' </summary>
+    Properties = 128
+    DefaultValues = 256
+    PortVisibility = 512
+    PortProgramOnly = 1024
+    ''' <summary>
     ''' All = 1 + 2 + 4 + 8 + 32 = 47; Resource (16) is not included, so All does not select it.
     ''' </summary>
     All = (Links + Formats + Visibility + Collapsibility + PageSetup)

@@ -381,7 +381,7 @@ Namespace Configuration.IP.SmartSense
             ' CustomActions, CustomImages) and item order, so changing any of these changes the
             ' output. Unlike HasChanged, this throws if a manager is Nothing.
             Using New [Shared].Runtime.ConcurrentExecutionScope(CompilableDataXmlWrittingMonitor)
-                Dim xmlDocument As New Xml.XmlDocument()
+                Dim xmlDocument As New System.Xml.XmlDocument()
                 Dim rootNode = [Shared].Xml.XmlTools.AppendElement(xmlDocument, "Common")
 
                 Dim enumerationsNode = [Shared].Xml.XmlTools.AppendElement(rootNode, "Enumerations")

@@ -37,6 +37,8 @@ Namespace Configuration.IP.SmartSense
         ''' </summary>
         <NonSerialized()> Private WithEvents m_EnumerationManager As SmartSenseEnumerationManager
         <NonSerialized()> Private WithEvents m_ValueManager As SmartSenseValueManager
+        <NonSerialized()> Private m_ManualChange As Boolean
+        <NonSerialized()> Private m_IsReferenceHolderObjectsUpdateSuspended As Boolean
         <NonSerialized()> Private WithEvents m_GroupDefinitionManager As SmartSenseGroupDefinitionManager
         <NonSerialized()> Private WithEvents m_CustomImageManager As SmartSenseCustomImageManager
 

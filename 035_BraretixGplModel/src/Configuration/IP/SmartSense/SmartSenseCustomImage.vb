@@ -84,7 +84,7 @@ Public Class SmartSenseCustomImage
             ' The clone is disposed after encoding. The bitmap held in Data stays alive.
             Using bmp As Bitmap = DirectCast(prop.Value, Bitmap).Clone()
                 bmp.Save(s, System.Drawing.Imaging.ImageFormat.Png)
-                info.AddValue("Data", New Serialization.Xml.OuterableObject(FormatProjectSerializationFilename(), s.ToArray()))
+                info.AddValue("Data", New Global.Braretix.Shared.Serialization.Xml.OuterableObject(FormatProjectSerializationFilename(), s.ToArray()))
             End Using
         End Using
     End Sub
@@ -108,7 +108,7 @@ Public Class SmartSenseCustomImage
     Private Sub DeserializeDataProperty(ByVal prop As ObjectProperty, ByVal info As SerializationInfo)
     '------------------------------------------------------------------------ *'
         Dim value As Object = Nothing
-        Serialization.SerializationTools.TryGetElementInSerializationInfo(info, "Data", value)
+        Global.Braretix.Shared.Serialization.SerializationTools.TryGetElementInSerializationInfo(info, "Data", value)
 
         Dim byteArray As Byte() = TryCast(value, Byte())
 
@@ -133,7 +133,7 @@ Public Class SmartSenseCustomImage
     Private Sub DeserializeDataCrcProperty(ByVal prop As ObjectProperty, info As SerializationInfo)
     '------------------------------------------------------------------------ *'
         Dim targetCrc As UInt32
-        Dim serializedCrcFound As Boolean = Serialization.SerializationTools.TryGetElementInSerializationInfo(info, "DataCrc", targetCrc)
+        Dim serializedCrcFound As Boolean = Global.Braretix.Shared.Serialization.SerializationTools.TryGetElementInSerializationInfo(info, "DataCrc", targetCrc)
 
         If (serializedCrcFound = False) Then
             targetCrc = ComputeImageCrc(Data.Value)
@@ -660,7 +660,7 @@ Public Class SmartSenseCustomImage
     Public Function GetConfigurationCrcData() As String Implements ISmartSenseConfigurationCrcDataProvider.GetConfigurationCrcData
         '---------------------------------------------------------------------- *'
         Using scope As New Braretix.Shared.Runtime.ConcurrentExecutionScope(Me.ConfigurationDataXmlWrittingMonitor)
-            Dim xmlDoc As New Xml.XmlDocument()
+            Dim xmlDoc As New System.Xml.XmlDocument()
             ObjectXmlHelper.WriteToXmlNode(Me, xmlDoc)
             Return xmlDoc.InnerXml
         End Using

@@ -148,7 +148,7 @@ Namespace Configuration.IP.SmartSense
             End If
 
             Dim bacnetHwOutputResource = TryCast(resource, BacnetIPHardwareOutputResource)
-            If bacnetHwOutputResource IsNot Nothing AndAlso bacnetHwOutputResource.SignalType.Value = BacnetIPOutputSignalType.None Then
+            If bacnetHwOutputResource IsNot Nothing AndAlso bacnetHwOutputResource.SignalType.Value = BacnetIPOutputSignalType.Unassigned Then
                 Return False
             End If
             Return True

@@ -276,11 +276,11 @@ Public Class SmartSenseGroupDefinitionManager
 
     Public Function GetGroupDefinition(Of T As SmartSenseGroupDefinition)(ByVal name As String) As T
         ' Names are compared ignoring case with invariant culture. Subtypes of T match too.
-        Return GetGroupDefinitions(Of T)().FirstOrDefault(Function(g As T) String.Equals(g.Name, name, StringComparison.InvariantCultureIgnoreCase))
+        Return GetGroupDefinitions(Of T)().FirstOrDefault(Function(g As T) String.Equals(g.Name.Value, name, StringComparison.InvariantCultureIgnoreCase))
     End Function
 
     Public Function GetGroupDefinition(ByVal type As Type, ByVal name As String) As SmartSenseGroupDefinition
-        Return GetGroupDefinitions(type).FirstOrDefault(Function(g As SmartSenseGroupDefinition) String.Equals(g.Name, name, StringComparison.InvariantCultureIgnoreCase))
+        Return GetGroupDefinitions(type).FirstOrDefault(Function(g As SmartSenseGroupDefinition) String.Equals(g.Name.Value, name, StringComparison.InvariantCultureIgnoreCase))
     End Function
 
     Public Function GetGroupDefinition(Of T As SmartSenseGroupDefinition)(ByVal index As Integer) As T

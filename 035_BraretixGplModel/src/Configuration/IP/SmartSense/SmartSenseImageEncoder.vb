@@ -187,7 +187,7 @@ Namespace Configuration.IP.SmartSense
         Dim yAxis As Integer = CInt((TargetImageSize.Height - imageHeight) / 2)
 
         'Draw image onto larger bitmap
-        Using canvas As Graphics = Graphics.FromImage(largerBitmap)
+        Using canvas As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(largerBitmap)
           ' Clearing first fills the border. With the default Transparent colour, the border stays
           ' see-through.
           canvas.Clear(m_ImagePaddingColor)

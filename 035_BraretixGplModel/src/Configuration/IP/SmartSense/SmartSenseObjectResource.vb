@@ -148,9 +148,9 @@ Namespace Configuration.IP.SmartSense
                 ' added later, is an analog input.
                 Select Case InputType.Value
                     Case SmartSenseInputType.Motion
-                        Return Bacnet.ObjectType.BINARY_INPUT
+                        Return Braretix.Network.Data.Bacnet.ObjectType.BinaryInput
                     Case Else
-                        Return Bacnet.ObjectType.ANALOG_INPUT
+                        Return Braretix.Network.Data.Bacnet.ObjectType.AnalogInput
                 End Select
             End Get
         End Property
@@ -724,8 +724,8 @@ Namespace Configuration.IP.SmartSense
             MyBase.BeginWriteToXmlNode(rootNode)
             ' For a binary input, COV increment and units are left out of the XML. The attributes
             ' stay on the object after writing.
-            Me.ObjectToWrite.CovIncrement.AddAttribute(New XmlVisibleAttribute(Me.ObjectToWrite.ObjectType = Braretix.Network.Data.Bacnet.ObjectType.ANALOG_INPUT))
-            Me.ObjectToWrite.ObjectUnit.AddAttribute(New XmlVisibleAttribute(Me.ObjectToWrite.ObjectType = Braretix.Network.Data.Bacnet.ObjectType.ANALOG_INPUT))
+            Me.ObjectToWrite.CovIncrement.AddAttribute(New XmlVisibleAttribute(Me.ObjectToWrite.ObjectType = Braretix.Network.Data.Bacnet.ObjectType.AnalogInput))
+            Me.ObjectToWrite.ObjectUnit.AddAttribute(New XmlVisibleAttribute(Me.ObjectToWrite.ObjectType = Braretix.Network.Data.Bacnet.ObjectType.AnalogInput))
         End Sub
 
         Protected Overrides Sub WriteVirtualPropertiesToXmlNode(node As XmlNode)

@@ -16,6 +16,7 @@ Namespace Configuration.IP.SmartSense
         <Description("Translation")> Translation = 0
         <Description("Translation & Rotation 90 deg")> TranslationRotation90 = 1
         <Description("Translation & Rotation 180 deg")> TranslationRotation180 = 2
+        <Description("None")> None = -2
 
     End Enum
 

@@ -1106,7 +1106,7 @@ Namespace Configuration.IP.SmartSense
         ''' <param name="newSystem">The new system to use.</param>
         ''' <remarks></remarks>
         Private Sub ChangeInternalElevationValue(newSystem As MeasurementSystem)
-            Dim elevationValue As SmartSenseNumericValue = TryCast(Me.GetValue(SmartSenseInternalValues.InternalElevation), SmartSenseNumericValue)
+            Dim elevationValue As SmartSenseNumericValue = TryCast(Me.GetValue(SmartSenseInternalValues.Elevation), SmartSenseNumericValue)
             If elevationValue IsNot Nothing Then
                 ' Any system other than US gets the metric template.
                 Dim valueTemplate As SmartSenseValueTemplate = SmartSenseValueTemplateManager.GetValueTemplate("InternalElevationMetricValueTemplate")
@@ -1123,7 +1123,7 @@ Namespace Configuration.IP.SmartSense
         ''' <param name="newSystem">The new system to use.</param>
         ''' <remarks></remarks>
         Private Sub ChangeInternalSpaceTempValue(newSystem As MeasurementSystem)
-            Dim spaceTempSetpointValue As SmartSenseNumericValue = TryCast(Me.GetValue(SmartSenseInternalValues.InternalSpace), SmartSenseNumericValue)
+            Dim spaceTempSetpointValue As SmartSenseNumericValue = TryCast(Me.GetValue(SmartSenseInternalValues.Temperature), SmartSenseNumericValue)
             If spaceTempSetpointValue IsNot Nothing Then
                 ' Any system other than US gets the metric template.
                 Dim valueTemplate As SmartSenseValueTemplate = SmartSenseValueTemplateManager.GetValueTemplate("InternalTemperatureMetricValueTemplate")

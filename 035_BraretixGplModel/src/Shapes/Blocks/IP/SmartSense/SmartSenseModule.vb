@@ -99,7 +99,7 @@ Namespace Shapes.Blocks.IP.SmartSense
 
         Public Overrides ReadOnly Property Category As BlockCategory
             Get
-                Return BlockCategory.SmartSense
+                Return BlockCategory.SmartSensor
             End Get
         End Property
 
