@@ -136,6 +136,13 @@ Public Class DeviceTemplate
         Return Nothing
     End Function
 
+    ''' <summary>
+    ''' Gets the first component of type T, matched as GetComponent(GetType(T)) does.
+    ''' </summary>
+    Public Function GetComponent(Of T)() As T
+        Return CType(CObj(GetComponent(GetType(T))), T)
+    End Function
+
     Public Function GetComponent(name As String) As DeviceTemplateComponent
         For Each comp As DeviceTemplateComponent In m_Components
             If (String.Equals(comp.Name, name, StringComparison.InvariantCultureIgnoreCase)) Then

@@ -226,7 +226,7 @@ Namespace Configuration.IP.SmartSense
         Protected Overridable Sub OnCustomImagePropertyChanged(ByVal sender As Object, ByVal e As SmartSenseCustomImagePropertyChangedEventArgs)
             ' Events are ignored when this holder or the changed image is not attached to a
             ' manager.
-            If Me.m_CustomImageManager Is Nothing OrElse e.CustomImage.Manager Is Nothing Then
+            If Me.m_CustomImageManager Is Nothing OrElse e.CustomImage.CustomImageManager Is Nothing Then
                 Return
             End If
 

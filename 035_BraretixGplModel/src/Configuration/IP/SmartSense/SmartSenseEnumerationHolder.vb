@@ -249,7 +249,7 @@ Namespace Configuration.IP.SmartSense
         End Sub
 
         Private Function GetSmartSenseEnumerationManager() As SmartSenseEnumerationManager
-            Dim smartsenseCommonResource = SmartSenseCommonResource.GetSmartSenseCommonResource(ResourceManager)
+            Dim smartsenseCommonResource = Global.Braretix.Gpl.Model.Configuration.IP.SmartSense.SmartSenseCommonResource.GetSmartSenseCommonResource(ResourceManager)
             If (smartsenseCommonResource Is Nothing) Then Return Nothing
             Return smartsenseCommonResource.EnumerationManager
         End Function

@@ -268,7 +268,7 @@ Namespace Configuration.IP.SmartSense
 
             ' One matching filter is enough, compared ignoring case.
             For Each supportedFilter In supportedFilters
-                For Each filter In languageElementFilters
+                For Each filter As String In languageElementFilters
                     If String.Equals(supportedFilter, filter, StringComparison.InvariantCultureIgnoreCase) Then Return True
                 Next
             Next

@@ -43,6 +43,11 @@ Namespace Configuration.IP.SmartSense
         Implements ISmartSenseCompilableCrcDataProvider
         Implements CustomEnumerations.IEnumerationsUser
 
+        ''' <summary>
+        ''' The name a module is shown under before it is given one, followed by its number.
+        ''' </summary>
+        Private Const DefaultName As String = "BLE Room Device"
+
 #Region "Constructors"
 
 
@@ -136,7 +141,7 @@ Namespace Configuration.IP.SmartSense
             If (relationWithConfiguration IsNot Nothing) Then
                 Me.ResourceManager.InsertRelationBefore(Me, commonResource, ResourceRelationshipType.Normal, relationWithConfiguration)
             Else
-                Me.ResourceManager.AddRelation(Me, commonResource)
+                Me.ResourceManager.AddRelation(Me, commonResource, ResourceRelationshipType.Normal)
             End If
 
             ' In presharp mode on load of an empty project, the 'MacAddress' property has a default value 
@@ -1040,7 +1045,7 @@ Namespace Configuration.IP.SmartSense
 
             Dim config As SmartSenseConfigurationResource = GetConfigurationResource(index)
             If (config IsNot Nothing) Then
-                Me.ResourceManager.AddRelation(Me, config)
+                Me.ResourceManager.AddRelation(Me, config, ResourceRelationshipType.Normal)
             End If
         End Sub
         Private Sub RemoveConfigurationResourceRelation(ByVal index As Integer)

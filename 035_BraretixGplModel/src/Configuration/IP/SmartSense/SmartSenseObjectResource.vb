@@ -319,7 +319,7 @@ Namespace Configuration.IP.SmartSense
                                                                                        End Function))
             ' The target index is read before the move. It depends on Alarm's position after all
             ' the Adds above, so changing the add order moves Tags in the property list.
-            Me.Properties.MoveItemToIndex(Me.Tags, Me.Properties.IndexOf(Me.AlarmProperty) - 1)
+            Me.Properties.MoveItemToIndex(Me.TagsProperty, Me.Properties.IndexOf(Me.AlarmProperty) - 1)
             ' Only the default alarm is attached here. Later swaps are attached in
             ' OnResourcePropertyChanged.
             DirectCast(Me.AlarmProperty.Value, IPResourceOwnedComponent).SetResource(Me)
@@ -647,6 +647,16 @@ Namespace Configuration.IP.SmartSense
         ''' <param name="internalValueIndex">the internal value index to handle</param>
         ''' <param name="inputType">the found input type</param>
         ''' <returns>true if input type was successfully computed, false if not</returns>
+        ''' <summary>
+        ''' gets the <see cref="SmartSenseInputType"/> values a model type declares through its <see cref="SupportedSmartSenseInputTypeAttribute"/> attributes
+        ''' </summary>
+        Public Shared Function GetSupportedSmartSenseInputTypes(ByVal modelType As SmartSenseModelType) As List(Of SmartSenseInputType)
+            Dim member = GetType(SmartSenseModelType).GetField([Enum].GetName(GetType(SmartSenseModelType), modelType))
+            If member Is Nothing Then Return New List(Of SmartSenseInputType)
+
+            Return member.GetCustomAttributes(GetType(SupportedSmartSenseInputTypeAttribute), False).Cast(Of SupportedSmartSenseInputTypeAttribute)().Select(Function(a) a.InputType).ToList()
+        End Function
+
         Public Shared Function TryGetSmartSenseInputTypeFromInternalValue(ByVal internalValueIndex As SmartSenseInternalValues, ByRef inputType As SmartSenseInputType) As Boolean
             ' This is a linear scan in enum order. If two input types share an index, the first
             ' one wins. When nothing matches, inputType is left unchanged.

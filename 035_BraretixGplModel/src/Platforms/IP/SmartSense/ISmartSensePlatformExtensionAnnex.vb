@@ -17,6 +17,8 @@ Namespace Platforms.IP.SmartSense
 
 #End Region
 
+        Sub CreateSmartSenseModuleDynamicBlockPorts(ByVal block As Braretix.Gpl.Model.Shapes.Blocks.IP.SmartSense.SmartSenseModule, ByVal resource As Braretix.Gpl.Model.Configuration.IP.SmartSense.SmartSenseModuleResource, ByVal creationInfo As Braretix.Gpl.Model.Shapes.Blocks.IP.SmartSense.SmartSenseModuleDymanicPortsCreationInfo)
+
     End Interface
 
 End Namespace

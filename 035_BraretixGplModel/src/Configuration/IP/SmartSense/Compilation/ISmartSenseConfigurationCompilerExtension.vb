@@ -14,6 +14,16 @@ Namespace Configuration.IP.SmartSense.Compilation
         ''' </summary>
         ReadOnly Property CompilableConfigurationTypes() As List(Of Type)
 
+        ReadOnly Property Compiler() As SmartSenseConfigurationCompiler
+
+#End Region
+
+#Region "Methods"
+
+        Sub AnalyseModuleConfiguration(ByVal compilationData As SmartSenseConfigurationCompilationData, ByVal [module] As SmartSenseModuleResource, ByVal config As SmartSenseConfigurationResource)
+
+        Sub BuildModuleOutput(ByVal compilationData As SmartSenseConfigurationCompilationData, ByVal [module] As SmartSenseModuleResource, ByVal config As SmartSenseConfigurationResource)
+
 #End Region
 
 

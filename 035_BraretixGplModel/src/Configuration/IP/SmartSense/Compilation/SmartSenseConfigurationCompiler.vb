@@ -184,7 +184,7 @@ Namespace Configuration.IP.SmartSense.Compilation
                 ' value reads from an internal input, its index maps to an input type, and the
                 ' module lacks that input type. An index with no input type mapping never warns.
                 ' Such a value is also left out by GatherModuleConfigurationValues.
-                If value IsNot Nothing AndAlso value.DataSourceType.Value = SmartSenseInputConnectionType.InternalInput AndAlso SmartSenseInputTypeHelper.TryGetSmartSenseInputTypeFromInternalValue(value.Index, inputType) = True AndAlso [module].SupportsInputType(inputType) = False Then
+                If value IsNot Nothing AndAlso value.DataSourceType.Value = SmartSenseValueDataSourceType.Internal AndAlso SmartSenseInputTypeHelper.TryGetSmartSenseInputTypeFromInternalValue(value.Index, inputType) = True AndAlso [module].SupportsInputType(inputType) = False Then
 
                     ' Define the source
                     Dim source As ISmartSenseEntity = valueHolder.NearestOwner(Of ISmartSenseEntity)()
@@ -741,7 +741,7 @@ Namespace Configuration.IP.SmartSense.Compilation
                 ' Values whose source is an internal input are never added by this loop. Internal
                 ' values enter only through the loop above, with its support checks. Holders
                 ' without a value are skipped.
-                If value IsNot Nothing AndAlso value.DataSourceType.Value <> SmartSenseInputConnectionType.InternalInput Then
+                If value IsNot Nothing AndAlso value.DataSourceType.Value <> SmartSenseValueDataSourceType.Internal Then
                     ' A non-static value is always kept. A static system value is kept only when
                     ' the module supports its index.
                     If value.IsStaticSystem = False OrElse [module].SupportsSystemValue(value.Index) Then

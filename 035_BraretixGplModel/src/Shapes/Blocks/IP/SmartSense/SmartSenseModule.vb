@@ -898,7 +898,7 @@ Namespace Shapes.Blocks.IP.SmartSense
 
             'Delegate container creation to platform that will contribute
             Dim platformExtension = resource.Project.DevicePlatform.GetPlatformExtensions().OfType(Of SmartSensePlatformExtension)().FirstOrDefault()
-            Debug.Assert(platformExtension IsNot Nothing, "Module should belong to a platform that contains a SmartSense platform extension.")
+            System.Diagnostics.Debug.Assert(platformExtension IsNot Nothing, "Module should belong to a platform that contains a SmartSense platform extension.")
 
             If platformExtension IsNot Nothing Then
                 platformExtension.CreateSmartSenseModuleDynamicBlockPorts(Me, resource, portsCreationInfo)
@@ -907,6 +907,18 @@ Namespace Shapes.Blocks.IP.SmartSense
             ' If the platform extension is missing, the creation info stays empty. Any existing
             ' dynamic ports then count as changed and are all removed.
             ApplyDynamicPortChanges(portsCreationInfo)
+        End Sub
+
+        ''' <summary>
+        ''' Builds the ports the resource gives this block and fails when two of them share a name.
+        ''' </summary>
+        Public Sub ValidateDuplicatePortNames(ByVal resource As SmartSenseModuleResource)
+            UpdateDynamicPorts(resource)
+
+            Dim duplicate = Me.InputPorts.Cast(Of IPort)().Concat(Me.OutputPorts.Cast(Of IPort)()).GroupBy(Function(p) p.Name, StringComparer.InvariantCultureIgnoreCase).FirstOrDefault(Function(g) g.Count() > 1)
+            If duplicate IsNot Nothing Then
+                Throw New InvalidConfigurationException(String.Format("More than one port of {0} is named {1}.", resource.ObjectName.Value, duplicate.Key), Nothing, Braretix.Gpl.Model.Compilation.ErrorSeverity.Error)
+            End If
         End Sub
 
         Private Sub ApplyDynamicPortChanges(ByVal portsCreationInfo As SmartSenseModuleDymanicPortsCreationInfo)
