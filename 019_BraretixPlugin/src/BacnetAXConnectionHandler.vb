@@ -259,6 +259,6 @@ Public Class HandlerParametersConfigurationCollection
         If existing IsNot Nothing Then
             BaseRemoveAt(BaseIndexOf(existing))
         End If
-        MyBase.BaseAdd(Count, element)
+        MyBase.BaseAdd(element)
     End Sub
 End Class
