@@ -7,6 +7,8 @@ namespace Braretix.Network.Data.Rest.Enumerations
   {
     Undefined = -1,
     NotOnline = -2,
-    Operational = 0
+    Operational = 0,
+    UploadInProgress = 1,
+    PoweringOff = 2
   }
 }

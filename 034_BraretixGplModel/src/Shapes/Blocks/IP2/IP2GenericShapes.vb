@@ -27,6 +27,30 @@ Namespace Shapes.Blocks.IP2
         Public Overrides Function GetPrimeBlockType() As Type
             Return GetType(IP2BacnetHardwareInput)
         End Function
+
+        ''' <summary>
+        ''' The alarm limit ports of the prime block, by the names its CreateAlarmInputPorts gives them.
+        ''' </summary>
+        <System.ComponentModel.Browsable(False)>
+        Public ReadOnly Property AlarmHighLimitInput As InputPort
+            Get
+                Return Me.InputPorts("AlarmHighLimit")
+            End Get
+        End Property
+
+        <System.ComponentModel.Browsable(False)>
+        Public ReadOnly Property AlarmLowLimitInput As InputPort
+            Get
+                Return Me.InputPorts("AlarmLowLimit")
+            End Get
+        End Property
+
+        <System.ComponentModel.Browsable(False)>
+        Public ReadOnly Property AlarmDeadbandInput As InputPort
+            Get
+                Return Me.InputPorts("AlarmDeadband")
+            End Get
+        End Property
     End Class
 
     ''' <summary>
@@ -54,6 +78,30 @@ Namespace Shapes.Blocks.IP2
         Public Overrides Function GetPrimeBlockType() As Type
             Return GetType(IP2BacnetHardwareOutput)
         End Function
+
+        ''' <summary>
+        ''' The alarm limit ports of the prime block, by the names its CreateAlarmInputPorts gives them.
+        ''' </summary>
+        <System.ComponentModel.Browsable(False)>
+        Public ReadOnly Property AlarmHighLimitInput As InputPort
+            Get
+                Return Me.InputPorts("AlarmHighLimit")
+            End Get
+        End Property
+
+        <System.ComponentModel.Browsable(False)>
+        Public ReadOnly Property AlarmLowLimitInput As InputPort
+            Get
+                Return Me.InputPorts("AlarmLowLimit")
+            End Get
+        End Property
+
+        <System.ComponentModel.Browsable(False)>
+        Public ReadOnly Property AlarmDeadbandInput As InputPort
+            Get
+                Return Me.InputPorts("AlarmDeadband")
+            End Get
+        End Property
     End Class
 
     ''' <summary>
@@ -162,6 +210,30 @@ Namespace Shapes.Blocks.IP2
         Public Overrides Function GetPrimeBlockType() As Type
             Return GetType(IP2BacnetAnalogValue)
         End Function
+
+        ''' <summary>
+        ''' The alarm limit ports of the prime block, by the names its CreateAlarmInputPorts gives them.
+        ''' </summary>
+        <System.ComponentModel.Browsable(False)>
+        Public ReadOnly Property AlarmHighLimitInput As InputPort
+            Get
+                Return Me.InputPorts("AlarmHighLimit")
+            End Get
+        End Property
+
+        <System.ComponentModel.Browsable(False)>
+        Public ReadOnly Property AlarmLowLimitInput As InputPort
+            Get
+                Return Me.InputPorts("AlarmLowLimit")
+            End Get
+        End Property
+
+        <System.ComponentModel.Browsable(False)>
+        Public ReadOnly Property AlarmDeadbandInput As InputPort
+            Get
+                Return Me.InputPorts("AlarmDeadband")
+            End Get
+        End Property
     End Class
 
     ''' <summary>

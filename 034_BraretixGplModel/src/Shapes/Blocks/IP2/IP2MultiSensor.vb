@@ -36,6 +36,12 @@ Namespace Shapes.Blocks.IP2
       End Get
     End Property
     ' ******************************************************************
+    ''' <summary>
+    ''' Bit numbers of fault and out-of-service in the BACnet status flags (in-alarm 0, fault 1, overridden 2, out-of-service 3).
+    ''' </summary>
+    Public Const StatusFlagsBitNumberFault As Integer = 1
+    Public Const StatusFlagsBitNumberOutOfService As Integer = 3
+    ' ******************************************************************
     Public Sub New()
       MyBase.New()
       ' This relies on MyBase.New having already created these ports through CreatePorts. The
