@@ -57,12 +57,12 @@ Namespace Compatibility.IP2
             ' assignment.
             Dim closeOutputValueResource = CType(project.ResourceManager.UnsupportedResources.OfType(Of Configuration.IP.BacnetIPHardwareOutputResource)().Where(Function(hwo) hwo.Index = toResource.CloseOutput.Value).FirstOrDefault(), Configuration.IP.BacnetIPHardwareOutputResource)
             Dim closeOutputConnectedResource = toResource.GetCloseOutputResource()
-            closeOutputConnectedResource.Alarm.Value = closeOutputValueResource.Alarm.Value
-            closeOutputConnectedResource.GenerateTrendLog.Value = closeOutputValueResource.GenerateTrendLog.Value
+            closeOutputConnectedResource.AlarmProperty.Value = closeOutputValueResource.AlarmProperty.Value
+            closeOutputConnectedResource.GenerateTrendLogProperty.Value = closeOutputValueResource.GenerateTrendLogProperty.Value
             Dim openOutputValueResource = CType(project.ResourceManager.UnsupportedResources.OfType(Of Configuration.IP.BacnetIPHardwareOutputResource)().Where(Function(hwo) hwo.Index = toResource.OpenOutput.Value).FirstOrDefault(), Configuration.IP.BacnetIPHardwareOutputResource)
             Dim openOutputConnectedResource = toResource.GetOpenOutputResource()
-            openOutputConnectedResource.Alarm.Value = openOutputValueResource.Alarm.Value
-            openOutputConnectedResource.GenerateTrendLog.Value = openOutputValueResource.GenerateTrendLog.Value
+            openOutputConnectedResource.AlarmProperty.Value = openOutputValueResource.AlarmProperty.Value
+            openOutputConnectedResource.GenerateTrendLogProperty.Value = openOutputValueResource.GenerateTrendLogProperty.Value
         End Sub
 
         Private Sub RestoreIP2FloatingOutputRelationWithIOModule(project As Project, fromResource As Configuration.IP.BacnetIPFloatingOutputResource, toResource As Configuration.IP2.IP2BacnetFloatingOutputResource)
@@ -116,13 +116,13 @@ Namespace Compatibility.IP2
             ' directly.
             Dim closeOutputValueResource = CType(project.ResourceManager.UnsupportedResources.OfType(Of Configuration.IP2.IP2BacnetHardwareOutputResource)().Where(Function(hwo) hwo.Index = toResource.CloseOutput.Value).FirstOrDefault(), Configuration.IP2.IP2BacnetHardwareOutputResource)
             Dim closeOutputConnectedResource = toResource.GetCloseOutputResource()
-            closeOutputConnectedResource.Alarm.Value = closeOutputValueResource.Alarm.Value
-            closeOutputConnectedResource.GenerateTrendLog.Value = closeOutputValueResource.GenerateTrendLog.Value
+            closeOutputConnectedResource.AlarmProperty.Value = closeOutputValueResource.AlarmProperty.Value
+            closeOutputConnectedResource.GenerateTrendLogProperty.Value = closeOutputValueResource.GenerateTrendLogProperty.Value
 
             Dim openOutputValueResource = CType(project.ResourceManager.UnsupportedResources.OfType(Of Configuration.IP2.IP2BacnetHardwareOutputResource)().Where(Function(hwo) hwo.Index = toResource.OpenOutput.Value).FirstOrDefault(), Configuration.IP2.IP2BacnetHardwareOutputResource)
             Dim openOutputConnectedResource = toResource.GetOpenOutputResource()
-            openOutputConnectedResource.Alarm.Value = openOutputValueResource.Alarm.Value
-            openOutputConnectedResource.GenerateTrendLog.Value = openOutputValueResource.GenerateTrendLog.Value
+            openOutputConnectedResource.AlarmProperty.Value = openOutputValueResource.AlarmProperty.Value
+            openOutputConnectedResource.GenerateTrendLogProperty.Value = openOutputValueResource.GenerateTrendLogProperty.Value
 
         End Sub
 

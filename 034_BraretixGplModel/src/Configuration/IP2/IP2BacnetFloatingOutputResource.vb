@@ -72,21 +72,21 @@ Namespace Configuration.IP2
         ''' </summary>
         Public Function ProvideWriteRequests() As List(Of IP2ConfigurationRequest) Implements IIP2Resource.ProvideWriteRequests
             Dim list As New List(Of IP2ConfigurationRequest)
-            Dim req = CreateDeviceConfigurationWriteRequest(Me)
+            Dim req = Me.CreateDeviceConfigurationWriteRequest()
             If req IsNot Nothing Then list.Add(req)
             Return list
         End Function
 
         Public Function ProvideReadRequests() As List(Of IP2ConfigurationRequest) Implements IIP2Resource.ProvideReadRequests
             Dim list As New List(Of IP2ConfigurationRequest)
-            Dim req = CreateDeviceConfigurationReadRequest(Me)
+            Dim req = Me.CreateDeviceConfigurationReadRequest()
             If req IsNot Nothing Then list.Add(req)
             Return list
         End Function
 
         Public Function ProvideDeleteRequests() As List(Of IP2ConfigurationRequest) Implements IIP2Resource.ProvideDeleteRequests
             Dim list As New List(Of IP2ConfigurationRequest)()
-            Dim req = CreateDeviceConfigurationDeleteRequest(Me)
+            Dim req = Me.CreateDeviceConfigurationDeleteRequest()
             If req IsNot Nothing Then list.Add(req)
             Return list
         End Function

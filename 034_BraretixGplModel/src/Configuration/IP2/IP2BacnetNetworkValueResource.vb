@@ -690,7 +690,7 @@ Namespace Configuration.IP2
 
         Public Function ProvideWriteRequests() As List(Of IP2ConfigurationRequest) Implements IIP2Resource.ProvideWriteRequests
             Dim requests = New List(Of IP2ConfigurationRequest)()
-            Dim writeRequest = CreateDeviceConfigurationWriteRequest(Me)
+            Dim writeRequest = Me.CreateDeviceConfigurationWriteRequest()
             If Not writeRequest Is Nothing Then requests.Add(writeRequest)
 
             Return requests
@@ -698,7 +698,7 @@ Namespace Configuration.IP2
 
         Public Function ProvideReadRequests() As List(Of IP2ConfigurationRequest) Implements IIP2Resource.ProvideReadRequests
             Dim requests = New List(Of IP2ConfigurationRequest)()
-            Dim readRequest = CreateDeviceConfigurationReadRequest(Me)
+            Dim readRequest = Me.CreateDeviceConfigurationReadRequest()
             If Not readRequest Is Nothing Then requests.Add(readRequest)
 
             Return requests
@@ -706,7 +706,7 @@ Namespace Configuration.IP2
 
         Public Function ProvideDeleteRequests() As List(Of IP2ConfigurationRequest) Implements IIP2Resource.ProvideDeleteRequests
             Dim requests = New List(Of IP2ConfigurationRequest)()
-            Dim deleteRequest = CreateDeviceConfigurationDeleteRequest(Me)
+            Dim deleteRequest = Me.CreateDeviceConfigurationDeleteRequest()
             If Not deleteRequest Is Nothing Then requests.Add(deleteRequest)
 
             Return requests
@@ -1544,7 +1544,7 @@ Namespace Configuration.IP2
             ' runtime objects are provided in controller's runtime objects
             ' if change, must be handled (see IP2DeviceControllerRuntimeObjectsProvider)
             Return New IP2RuntimeObjectCollection({
-                CreateRuntimeObjectFromRequest(Me, IP2RuntimeObjectType.NetworkValue, "WriteBacnetRemoteObject")
+                Me.CreateRuntimeObjectFromRequest(IP2RuntimeObjectType.NetworkValue, "WriteBacnetRemoteObject")
             })
         End Function
 
@@ -1559,9 +1559,9 @@ Namespace Configuration.IP2
         Private Function GetBindingAbsoluteUri() As String Implements IIP2BindingUriProvider.GetBindingAbsoluteUri
             Dim key = Operation.Value
             If key = BacnetIPNetworkValueOperation.ToRemoteObject Then
-                Return GetComponentRequestAbsoluteUri(Me, "WriteBacnetRemoteObject")
+                Return Me.GetComponentRequestAbsoluteUri("WriteBacnetRemoteObject")
             Else
-                Return GetComponentRequestAbsoluteUri(Me, "GetBacnetRemoteProperty")
+                Return Me.GetComponentRequestAbsoluteUri("GetBacnetRemoteProperty")
             End If
         End Function
 
