@@ -10,7 +10,7 @@ Namespace Configuration.IP.SmartSense
     ''' </summary>
     <Serializable()>
     Public Class SmartSenseEnumerationHolder
-        Inherits Component
+        Inherits Braretix.Shared.Properties.Component
 
         <NonSerialized()>
         Private m_ManualChange As Boolean
@@ -249,7 +249,7 @@ Namespace Configuration.IP.SmartSense
         End Sub
 
         Private Function GetSmartSenseEnumerationManager() As SmartSenseEnumerationManager
-            Dim smartsenseCommonResource = SmartSenseCommonResource.GetSmartSenseCommonResource(ResourceManager)
+            Dim smartsenseCommonResource = Global.Braretix.Gpl.Model.Configuration.IP.SmartSense.SmartSenseCommonResource.GetSmartSenseCommonResource(ResourceManager)
             If (smartsenseCommonResource Is Nothing) Then Return Nothing
             Return smartsenseCommonResource.EnumerationManager
         End Function
