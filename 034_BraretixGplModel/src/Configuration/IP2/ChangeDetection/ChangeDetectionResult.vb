@@ -176,7 +176,7 @@ Namespace Configuration.IP2.ChangeDetection
         Public Function TryGetItemByIdentifier(ByVal identifier As ChangeIdentifier, _
                                                ByRef item As ChangeDetectionResult) As Boolean
             SyncLock Me.SyncRoot
-                For Each resource In Me
+                For Each resource As ChangeDetectionResult In Me
                     If ChangeIdentifier.AreEqual(identifier, resource.Identifier) Then
                         item = resource
                         Return True

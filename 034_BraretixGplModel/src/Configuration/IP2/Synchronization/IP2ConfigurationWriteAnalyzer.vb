@@ -165,7 +165,7 @@ Namespace Configuration.IP2.Synchronization
             ' claiming it, and is queued for deletion.
             Dim ignoredDevices As New List(Of GfxServiceDeviceConfigurationInfo)(deviceConfigs)
 
-            For Each resource In resources
+            For Each resource As IIP2Resource In resources
                 ' Write configurations
                 Dim writeRequests = resource.ProvideWriteRequests()
                 ' A resource without write requests claims no device configuration, so a device

@@ -480,9 +480,9 @@ Namespace Configuration.IP2.Synchronization
             ' boolean that is true for any non-zero value. Single and Double are passed through
             ' unchanged. Every other type becomes an integer.
             Select Case ObjectToWrite.DataType.Value
-                Case ModbusPointDataType.Digital
+                Case ModbusPointDataType.Bit
                     value = (ObjectToWrite.DefaultValue.Value <> 0)
-                Case ModbusPointDataType.Single, ModbusPointDataType.Double
+                Case ModbusPointDataType.Float, ModbusPointDataType.Double
                     value = ObjectToWrite.DefaultValue.Value
                 Case Else
                     ' CInt rounds a fractional value to the nearest integer, with halves going to

@@ -61,7 +61,7 @@ Namespace Configuration.IP2.Synchronization
             ' Binary outputs write the default as a JSON boolean, true for any nonzero value (0.0
             ' gives false, 1.0 or 0.5 gives true). Other object types write the raw value.
             Select Case ObjectToWrite.ObjectType
-                Case ObjectType.BINARY_OUTPUT
+                Case ObjectType.BinaryOutput
                     value = (ObjectToWrite.Default.Value <> 0F)
                 Case Else
                     value = ObjectToWrite.Default.Value
@@ -76,7 +76,7 @@ Namespace Configuration.IP2.Synchronization
             ' Order matters. An output definition with duo mode None always writes "Default",
             ' whatever DuoUseTriac holds. The triac flag only picks between the two duo values.
             Select Case True
-                Case ObjectToWrite.GetOutputDefinition.DigitalOutputDuoMode = BacnetIPDigitalOutputDuoMode.None
+                Case ObjectToWrite.GetOutputDefinition.DigitalOutputDuoMode = BacnetIPDigitalOutputDuoMode.NotSelectable
                     value = "Default"
                 Case ObjectToWrite.DuoUseTriac.Value
                     value = "Duo24Vac"

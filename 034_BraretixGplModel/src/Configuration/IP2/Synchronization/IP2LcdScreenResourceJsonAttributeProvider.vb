@@ -69,7 +69,7 @@ Namespace Configuration.IP2.Synchronization
                 propertyAttributes.AddAttribute(ip2lcd.AboutScreenLines, New JsonPropertyPathAttribute("about"))
                 propertyAttributes.AddAttribute(ip2lcd.AboutImage, New JsonPropertyPathAttribute("about"))
                 ' Favorites are written as a JSON array.
-                propertyAttributes.AddAttribute(ip2lcd.FavoritesGroups, New JsonCollectionRepresentationAttribute(JsonCollectionRepresentation.Array))
+                propertyAttributes.AddAttribute(ip2lcd.FavoritesGroups, New JsonCollectionRepresentationAttribute(JsonCollectionRepresentation.AsArray))
 
                 ' Default hides the screen content and Store shows it. Any other context adds
                 ' neither.

@@ -53,7 +53,7 @@ Namespace Configuration.IP2.Synchronization
                     Return False
                 Case prop Is ObjectToRead.CovIncrement
                     ' A COV increment only applies to analog outputs.
-                    Return ObjectToRead.ObjectType = ObjectType.analog_output
+                    Return ObjectToRead.ObjectType = ObjectType.AnalogOutput
                 Case prop Is ObjectToRead.AlarmProperty
                     ' The alarm is read only if the resource already has one. A null alarm stays
                     ' null even if the JSON holds one.

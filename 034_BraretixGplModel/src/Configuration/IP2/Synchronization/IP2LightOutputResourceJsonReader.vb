@@ -64,13 +64,13 @@ Namespace Configuration.IP2.Synchronization
                 ' holds.
                 Case prop Is ObjectToRead.DimmingManagement
                     'DimmingManagement should only be read when bacnet type is an analog output
-                    Return ObjectToRead.ObjectType = ObjectType.analog_output
+                    Return ObjectToRead.ObjectType = ObjectType.AnalogOutput
                 Case prop Is ObjectToRead.FadeTime
                     'FadeTime should only be read when bacnet type is an analog output
-                    Return ObjectToRead.ObjectType = ObjectType.analog_output
+                    Return ObjectToRead.ObjectType = ObjectType.AnalogOutput
                 Case prop Is ObjectToRead.ObjectUnit
                     'ObjectUnit should only be read when bacnet type is an analog output
-                    Return ObjectToRead.ObjectType = ObjectType.analog_output
+                    Return ObjectToRead.ObjectType = ObjectType.AnalogOutput
             End Select
 
             Return True
@@ -185,7 +185,7 @@ Namespace Configuration.IP2.Synchronization
                     valueAsSingle = Single.NaN
                 Else
                     Select Case ObjectToRead.ObjectType
-                        Case ObjectType.binary_output
+                        Case ObjectType.BinaryOutput
                             ' Binary outputs store 1 for true and 0 for false. Convert.ToBoolean
                             ' maps any non-zero number to true, so 2 becomes 1, and it throws
                             ' FormatException on strings other than "True" or "False".
@@ -210,13 +210,13 @@ Namespace Configuration.IP2.Synchronization
             'and the legacy FactoryController.cpp => EnumInputToFormatMap and CreateEngineeringUnitFormat.
             Select Case ObjectToRead.ObjectType
                 ' The format is built from the ObjectUnit value the resource holds at this point.
-                Case ObjectType.analog_output
+                Case ObjectType.AnalogOutput
                     'Analog output have engineering units
                     ReadFormatFromObjectUnit(ObjectToRead.ObjectUnit.Value)
 
                 ' For binary outputs the format comes from the true and false texts. All other
                 ' object types read no format.
-                Case ObjectType.binary_output
+                Case ObjectType.BinaryOutput
                     'Binary output have state texts.    
                     ReadFormatFromTrueAndFalseTexts(ReadTrueAndFalseTexts(rootNode))
             End Select
@@ -244,11 +244,11 @@ Namespace Configuration.IP2.Synchronization
             If ObjectToRead.ResourceFormat Is Nothing Then
                 ' With no format yet, it is read whatever the object type is.
                 Return True
-            ElseIf ObjectToRead.ObjectType = ObjectType.analog_output Then
+            ElseIf ObjectToRead.ObjectType = ObjectType.AnalogOutput Then
                 ' An existing format is replaced only when its kind fits the object type:
                 ' engineering units for analog outputs, boolean or enum for binary outputs.
                 Return TypeOf ObjectToRead.ResourceFormat Is Shapes.Blocks.EngineeringUnitsFormat
-            ElseIf ObjectToRead.ObjectType = ObjectType.binary_output Then
+            ElseIf ObjectToRead.ObjectType = ObjectType.BinaryOutput Then
                 Return TypeOf ObjectToRead.ResourceFormat Is Shapes.Blocks.BooleanFormat OrElse
                        TypeOf ObjectToRead.ResourceFormat Is Shapes.Blocks.EnumFormat
             End If

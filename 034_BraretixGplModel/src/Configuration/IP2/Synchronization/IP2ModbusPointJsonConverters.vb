@@ -134,7 +134,7 @@ Namespace Configuration.IP2.Synchronization
             If JsonTools.ReadIfAvailable(node, jsonPropertyName, valueName) Then
                 Select Case valueName
                     Case "Coils"
-                        ObjectToRead.RegisterType.FastSetValue(ModbusRegisterType.Coils)
+                        ObjectToRead.RegisterType.FastSetValue(ModbusRegisterType.Coil)
                     Case "DiscreteInput"
                         ObjectToRead.RegisterType.FastSetValue(ModbusRegisterType.DiscreteInput)
                     Case "InputRegister"
@@ -160,9 +160,9 @@ Namespace Configuration.IP2.Synchronization
             If JsonTools.ReadIfAvailable(node, jsonPropertyName, valueName) Then
                 Select Case valueName
                     Case "Read"
-                        ObjectToRead.AccessType.FastSetValue(ModbusPointAccessType.Read)
+                        ObjectToRead.AccessType.FastSetValue(ModbusPointAccessType.[ReadOnly])
                     Case "Write"
-                        ObjectToRead.AccessType.FastSetValue(ModbusPointAccessType.Write)
+                        ObjectToRead.AccessType.FastSetValue(ModbusPointAccessType.[WriteOnly])
                     Case "ReadWrite"
                         ObjectToRead.AccessType.FastSetValue(ModbusPointAccessType.ReadWrite)
                     Case Else

@@ -98,7 +98,7 @@ Namespace Configuration.IP2.Synchronization
                 Case prop Is ObjectToRead.CovIncrement
                     ' CovIncrement is read only for analog inputs. Every other object type keeps
                     ' its current value even if the JSON carries the field.
-                    Return ObjectToRead.ObjectType = Braretix.Network.Data.Bacnet.ObjectType.ANALOG_INPUT
+                    Return ObjectToRead.ObjectType = Braretix.Network.Data.Bacnet.ObjectType.AnalogInput
 
             End Select
 
@@ -180,9 +180,9 @@ Namespace Configuration.IP2.Synchronization
             ' properties fall through to True.
             Select Case True
                 Case prop Is ObjectToWrite.ObjectUnit
-                    Return ObjectToWrite.ObjectType = Braretix.Network.Data.Bacnet.ObjectType.ANALOG_INPUT
+                    Return ObjectToWrite.ObjectType = Braretix.Network.Data.Bacnet.ObjectType.AnalogInput
                 Case prop Is ObjectToWrite.CovIncrement
-                    Return ObjectToWrite.ObjectType = Braretix.Network.Data.Bacnet.ObjectType.ANALOG_INPUT
+                    Return ObjectToWrite.ObjectType = Braretix.Network.Data.Bacnet.ObjectType.AnalogInput
 
             End Select
 
@@ -200,7 +200,7 @@ Namespace Configuration.IP2.Synchronization
         Private Sub WriteTrueAndFalseTexts(rootNode As JContainer)
             ' Only binary inputs get state texts. Index 0 of the format's states becomes
             ' "inactive-text" and index 1 becomes "active-text".
-            If ObjectToWrite.ObjectType = Braretix.Network.Data.Bacnet.ObjectType.BINARY_INPUT Then
+            If ObjectToWrite.ObjectType = Braretix.Network.Data.Bacnet.ObjectType.BinaryInput Then
                 Dim trueAndFalseTexts = EnumStatesHelper.GetBinaryStatesFromFormat(ObjectToWrite.ResourceFormat, ObjectToWrite.Project)
 
                 JsonTools.WriteElementValueFromPath(rootNode, "inactive-text", trueAndFalseTexts(0))
@@ -302,7 +302,7 @@ Namespace Configuration.IP2.Synchronization
                             ObjectToRead.ReadMethod.Save()
                         Case String.Equals("CovConfirmed", CStr(nodeProp.Value), StringComparison.OrdinalIgnoreCase),
                              String.Equals("Cov", CStr(nodeProp.Value), StringComparison.OrdinalIgnoreCase)
-                            ObjectToRead.ReadMethod.Value = BacnetIPNetworkValueReadMethod.Cov
+                            ObjectToRead.ReadMethod.Value = BacnetIPNetworkValueReadMethod.SubscribeCOV
                             ObjectToRead.ReadMethod.Save()
                         Case String.Equals("ReceiveBroadcast", CStr(nodeProp.Value), StringComparison.OrdinalIgnoreCase)
                             ObjectToRead.ReadMethod.Value = BacnetIPNetworkValueReadMethod.ReceiveBroadcast
@@ -350,7 +350,7 @@ Namespace Configuration.IP2.Synchronization
                 Select Case ObjectToWrite.ReadMethod.Value
                     Case BacnetIPNetworkValueReadMethod.Poll
                         value = "Poll"
-                    Case BacnetIPNetworkValueReadMethod.Cov
+                    Case BacnetIPNetworkValueReadMethod.SubscribeCOV
                         value = If(ObjectToWrite.ConfirmedCov.Value, "CovConfirmed", "Cov")
                     Case BacnetIPNetworkValueReadMethod.ReceiveBroadcast
                         value = "ReceiveBroadcast"

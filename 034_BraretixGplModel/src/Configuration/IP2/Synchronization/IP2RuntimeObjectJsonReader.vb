@@ -490,7 +490,7 @@ Namespace Configuration.IP2.Synchronization
                 ' Units apply only to analog inputs. For every other object type ObjectUnit is
                 ' skipped when reading.
                 Case prop Is ObjectToRead.ObjectUnit
-                    Return ObjectToRead.ObjectType = ObjectType.ANALOG_INPUT
+                    Return ObjectToRead.ObjectType = ObjectType.AnalogInput
 
                 Case Else
                     Return True
@@ -503,7 +503,7 @@ Namespace Configuration.IP2.Synchronization
         ''' </summary>
         Protected Overrides Sub ReadFormatFromJContainer(rootNode As JContainer)
             Select Case ObjectToRead.ObjectType
-                Case ObjectType.ANALOG_INPUT
+                Case ObjectType.AnalogInput
                     ReadFormatFromObjectUnit(ObjectToRead.ObjectUnit.Value)
             End Select
         End Sub
@@ -518,7 +518,7 @@ Namespace Configuration.IP2.Synchronization
                 Return True
             Else
                 Select Case ObjectToRead.ObjectType
-                    Case ObjectType.ANALOG_INPUT
+                    Case ObjectType.AnalogInput
                         Return TypeOf CType(ObjectToRead, ResourceUsageInfo).ResourceFormat Is EngineeringUnitsFormat
 
                     Case Else
@@ -564,7 +564,7 @@ Namespace Configuration.IP2.Synchronization
                 ' CovIncrement is read only for analog inputs. This matches the Bacnet writer,
                 ' even though the attribute provider makes it visible for every object type.
                 Case prop Is ObjectToRead.CovIncrement
-                    Return ObjectToRead.ObjectType = ObjectType.ANALOG_INPUT
+                    Return ObjectToRead.ObjectType = ObjectType.AnalogInput
 
                 Case Else
                     Return True
@@ -599,9 +599,9 @@ Namespace Configuration.IP2.Synchronization
                 ' ObjectUnit and CovIncrement are written only for analog inputs, so other object
                 ' types produce JSON without "units" or "cov-increment".
                 Case prop Is ObjectToWrite.ObjectUnit
-                    Return ObjectToWrite.ObjectType = ObjectType.ANALOG_INPUT
+                    Return ObjectToWrite.ObjectType = ObjectType.AnalogInput
                 Case prop Is ObjectToWrite.CovIncrement
-                    Return ObjectToWrite.ObjectType = ObjectType.ANALOG_INPUT
+                    Return ObjectToWrite.ObjectType = ObjectType.AnalogInput
 
                 Case Else
                     Return True
@@ -618,7 +618,7 @@ Namespace Configuration.IP2.Synchronization
         End Sub
 
         Private Sub WriteTrueAndFalseTexts(rootNode As JContainer)
-            If ObjectToWrite.ObjectType = ObjectType.BINARY_INPUT Then
+            If ObjectToWrite.ObjectType = ObjectType.BinaryInput Then
                 ' The state list must hold at least two entries. Index 0 becomes the inactive text
                 ' and index 1 the active text, and a shorter list throws here.
                 Dim state As List(Of String) = EnumStatesHelper.GetBinaryStatesFromFormat(CType(ObjectToWrite, ResourceUsageInfo).ResourceFormat, CType(ObjectToWrite, ResourceUsageInfo).Project)

@@ -90,8 +90,8 @@ Public Class IP2TimerResourceJsonReader
         If JsonTools.ReadIfAvailable(Of String)(node, propertyName, value) Then
             Dim direction As BacnetIPTimerDirection
             Select Case value
-                Case "Up" : direction = BacnetIPTimerDirection.Up
-                Case "Down" : direction = BacnetIPTimerDirection.Down
+                Case "Up" : direction = BacnetIPTimerDirection.CountUp
+                Case "Down" : direction = BacnetIPTimerDirection.CountDown
                 Case Else : Throw New JSonReadException(node, propertyName, $"{value} is not a valid {GetType(BacnetIPTimerDirection).Name} enum member")
             End Select
             Me.ObjectToRead.Direction.FastSetValue(direction)
@@ -167,7 +167,7 @@ Public Class IP2TimerResourceJsonWriter
 
     Private Sub WriteDirectionToJObject(node As JContainer)
         ' Every value other than Up is written as "Down", so reading it back yields Down.
-        Dim value As String = If(Me.ObjectToWrite.Direction.Value = BacnetIPTimerDirection.Up, "Up", "Down")
+        Dim value As String = If(Me.ObjectToWrite.Direction.Value = BacnetIPTimerDirection.CountUp, "Up", "Down")
         Dim propertyName As String = MyBase.AttributeResolver.GetJsonPropertyName(Me.ObjectToWrite.Direction)
 
         JsonTools.WriteElementValueFromPath(node, propertyName, value)
