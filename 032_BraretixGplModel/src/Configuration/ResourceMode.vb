@@ -219,5 +219,15 @@ Public Enum ResourceMode
     ''' </summary>
     AddWithOptions                  = 56 * 2 ^ 11
 
+    ''' <summary>
+    ''' Modes the SmartSense resources name. No file settles their values: they take the next
+    ''' multiples of 2 ^ 11.
+    ''' </summary>
+    SolidState                      = 57 * 2 ^ 11
+    OnlyOne                         = 58 * 2 ^ 11
+    ShownInBOM                      = 59 * 2 ^ 11
+    BacnetMstp                      = 60 * 2 ^ 11
+    Modbus                          = 61 * 2 ^ 11
+
 End Enum
 End Namespace
