@@ -285,7 +285,7 @@ Namespace Properties
         ''' name. Attributes are read from the type argument T, not from the runtime type of the
         ''' item.
         ''' </summary>
-        Private Function GetUniqueNameForNewElement(ByVal currentName As String) As String
+        Public Function GetUniqueNameForNewElement(ByVal currentName As String) As String
             Dim baseName As String
             If Not String.IsNullOrEmpty(currentName) Then
                 baseName = currentName

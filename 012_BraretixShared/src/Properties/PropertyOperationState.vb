@@ -68,6 +68,13 @@ Namespace Properties
     Reconfigure
     None
     Forbidden
+    ''' <summary>
+    ''' States the platform plug-ins' points name when they set a property's operational state.
+    ''' </summary>
+    Automatic
+    Reset
+    Creation
+    Configuration
     Calculated
     Busy
     Designer

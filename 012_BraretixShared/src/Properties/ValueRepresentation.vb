@@ -66,6 +66,12 @@ Namespace Properties
     Strict
     DisplayName
     Unspecified
+    ''' <summary>
+    ''' Forms the platform plug-ins' points ask for; the writers treat them as the default form.
+    ''' </summary>
+    DefaultRawValue
+    Description
+    Direct
   End Enum
 End Namespace
 #End Region

@@ -107,6 +107,12 @@ Namespace Units
         PascalUnit = 53
         LuxUnit = 37
         CO2Ppm = 96
+        ''' <summary>
+        ''' Names the M-Bus plug-in gives units: EU_95 is no units; kWhReverseRate3 is an M-Bus
+        ''' unit no file settles (a value from the proprietary range, chosen).
+        ''' </summary>
+        EU_95 = 95
+        kWhReverseRate3 = 50003
     End Enum
 
 End Namespace

@@ -33,5 +33,10 @@ Namespace Compilation
       ''' </summary>
       ''' ----------------------------------------------------------------------
       [Error] = 3
+
+      ''' <summary>
+      ''' An error after which the block's code cannot be generated. No file settles the value: the next one.
+      ''' </summary>
+      CanNotContinueError = 4
    End Enum
 End Namespace

@@ -219,5 +219,24 @@ Public Enum ResourceMode
     ''' </summary>
     AddWithOptions                  = 56 * 2 ^ 11
 
+    ''' <summary>
+    ''' Modes the platform plug-ins (EnOcean, NLight, ByteLight) name. No file settles their values:
+    ''' each takes the next number of the same field; when the field is full, the sign bit, which no
+    ''' other mode uses, is set beside it.
+    ''' </summary>
+    BACnetIP1                       = 57 * 2 ^ 11
+    BACnetMSTP1                     = 58 * 2 ^ 11
+    Discrete                        = 59 * 2 ^ 11
+    Executable                      = 60 * 2 ^ 11
+    Exportable                      = 61 * 2 ^ 11
+    Sensor                          = 62 * 2 ^ 11
+    MultiChannel                    = 63 * 2 ^ 11
+    Named                           = -2 ^ 31 + 1 * 2 ^ 11
+    Network                         = -2 ^ 31 + 2 * 2 ^ 11
+    Monitor                         = -2 ^ 31 + 3 * 2 ^ 11
+    Unique                          = -2 ^ 31 + 4 * 2 ^ 11
+    Use                             = -2 ^ 31 + 5 * 2 ^ 11
+    Managed                         = -2 ^ 31 + 6 * 2 ^ 11
+
 End Enum
 End Namespace

@@ -7,6 +7,10 @@ Public Enum InstructionGenerationMode
     ''' </summary>
     ReadValue       = 2 ^ 0
     WriteValue      = 2 ^ 1
+    ''' <summary>
+    ''' The multi-value-point pass the EnOcean device block skips. No file settles the value: the next bit.
+    ''' </summary>
+    MVPOperation    = 2 ^ 2
 
 End Enum
 End Namespace

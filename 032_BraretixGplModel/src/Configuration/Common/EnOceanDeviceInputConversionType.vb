@@ -10,5 +10,11 @@ Public Enum EnOceanDeviceInputConversionType As Integer
     Linear
     Digital
     MultiRange
+    ''' <summary>
+    ''' Conversions the IP EnOcean points name. No file settles their values: the next ones.
+    ''' </summary>
+    DeviceProfile
+    LookupTable
+    BinaryStateLookupTable
 End Enum
 End Namespace

@@ -8,5 +8,10 @@ Public Enum EnOceanDeviceInputPropertyType As Integer
     Text
     [Enum]
     StateTextEnum
+    ''' <summary>
+    ''' Types the IP EnOcean points name for their offsets. No file settles their values: the next ones.
+    ''' </summary>
+    UInt8
+    [String]
 End Enum
 End Namespace

@@ -28,6 +28,10 @@ Namespace Shapes.Blocks
             [IntegratedValue] = 342
             [Marathon] = 343
             [Maintain] = 344
+            ''' <summary> Category of the IP platform plug-ins' blocks (value chosen: no file settles it). </summary>
+            [IP] = 345
+            [Miscellaneous] = 346
+            [Device] = 347
             [NotDefined] = 255
             [User] = 1000
         End Enum

@@ -18,5 +18,17 @@ Namespace Shapes.Blocks
     ''' All = 1 + 2 + 4 + 8 + 32 = 47; Resource (16) is not included, so All does not select it.
     ''' </summary>
     All = (Links + Formats + Visibility + Collapsibility + PageSetup)
+    ''' <summary>
+    ''' Options the M-Bus device block names. No file settles their values: the next free bits.
+    ''' </summary>
+    InputsOutputs = 128
+    BarSegments = 256
+    ''' <summary>
+    ''' Options the EnOcean device block names. No file settles their values: the next free bits.
+    ''' </summary>
+    AnnotationText = 512
+    Port = 1024
+    Geometry = 2048
+    Text = 4096
   End Enum
 End Namespace

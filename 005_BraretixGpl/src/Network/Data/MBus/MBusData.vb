@@ -46,7 +46,7 @@ Namespace Network.Data.MBus
         ''' <summary>
         ''' One request returns every device with its expanded sub-objects.
         ''' </summary>
-        Public Overridable Sub ReadFromDevice(device As IDevice) Implements IReadableObject.ReadFromDevice
+        Public Overridable Sub ReadFromDevice(device As IDevice)
 
             Dim multipleMBusDeviceInfo = New NameResolutionXmlDocument() With {
                         .NameResolver = New XmlTypeNameResolver(Assembly.GetExecutingAssembly())
@@ -214,7 +214,7 @@ Namespace Network.Data.MBus
         ''' Device properties are read first and the points second. UniqueId is evaluated again for
         ''' the point request, after the response has been applied to this object.
         ''' </summary>
-        Public Overridable Sub ReadFromDevice(device As IDevice) Implements IReadableObject.ReadFromDevice
+        Public Overridable Sub ReadFromDevice(device As IDevice)
             Dim singleMBusDeviceInfo = New NameResolutionXmlDocument() With {
                         .NameResolver = New XmlTypeNameResolver(Assembly.GetExecutingAssembly())
                     }

@@ -84,7 +84,7 @@ Namespace Network.Data.MBus
             End Get
         End Property
 
-        Public ReadOnly Property Logger As Logger Implements IReadableObject.Logger
+        Public ReadOnly Property Logger As Logger
             Get
                 Return m_Log
             End Get

@@ -26,7 +26,7 @@ Namespace Network.Data.MBus
         Private ReadOnly Property DiscoverAllPointsRestPath As String = "protocols/m-bus/devices/{0}/points?encode=xml&$expand=*"
         Private ReadOnly m_Log As Logger = LogManager.GetLogger(LoggerNameProvider.Discovery)
 
-        Public ReadOnly Property Logger As Logger Implements IReadableObject.Logger
+        Public ReadOnly Property Logger As Logger
             Get
                 Return m_Log
             End Get

@@ -36,7 +36,7 @@ Namespace Model.Compilation.IP.EnOcean
                 ' mode leave the output untouched.
                 If generationMode = Compilation.StackBased.InstructionGenerationMode.MVPOperation Then
                     Return
-                ElseIf generationMode = Compilation.StackBased.InstructionGenerationMode.ReadOperationPrologue Then
+                ElseIf generationMode = Compilation.StackBased.InstructionGenerationMode.ReadValue Then
                     ' The RSSI and Update suffixes are tested before the point lookup, so a point
                     ' whose name ends with either is read as that device value instead.
                     If port.Name.EndsWith("RSSI") Then
@@ -44,12 +44,12 @@ Namespace Model.Compilation.IP.EnOcean
                         ' zero, e.g. index 3 pushes 196608 (0x30000).
                         compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PUSH, String.Format("Push {0} to specify the index of the element to read.", resource.Index),
                                               New IPDataParameter(resource.Index << 16)))
-                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.IO_RD3_IMMEDIAT, "Read the port RSSI value.",
+                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the port RSSI value.",
                                               New LiteralParameter(456, 2)))
                     ElseIf port.Name.EndsWith("Update") Then
                         compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PUSH, String.Format("Push {0} to specify the index of the element to read.", resource.Index),
                                               New IPDataParameter(resource.Index << 16)))
-                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.IO_RD3_IMMEDIAT, "Read the port Update value.",
+                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the port Update value.",
                                               New LiteralParameter(128, 2)))
                     Else
                         Dim point As EnOceanPoint = resource.Points.Value.FirstOrDefault(Function(p) p.Name.Value = portName)
@@ -59,7 +59,7 @@ Namespace Model.Compilation.IP.EnOcean
                         compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PUSH, String.Format("Push {0} to specify the device index and point id to read.", pointId),
                                               New IPDataParameter(pointId)))
 
-                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.IO_RD3_IMMEDIAT, String.Format("Read the value of EnOcean Point {0}", point.Name.Value),
+                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, String.Format("Read the value of EnOcean Point {0}", point.Name.Value),
                                               New LiteralParameter(21, 2)))
                     End If
 

@@ -63,7 +63,7 @@ Namespace Model.Configuration.IP.EnOcean
             End Get
         End Property
 
-        Public ReadOnly Property ErrorMessage As String Implements IEnOceanDeviceLearnManager.ErrorMessage
+        Public ReadOnly Property ErrorMessage As String
             Get
                 Return m_ErrorMessage
             End Get

@@ -31,7 +31,7 @@ Namespace Model.Configuration.IP.EnOcean
 #Region "Properties"
         <Category("General")>
         <DisplayName("Object name")>
-        <SerializableProperty(False), XmlElementName("Name")>
+        <SerializableProperty(False), [Shared].Properties.XmlElementName("Name")>
         Public ReadOnly Property ObjectName As ReflectionMemberProperty(Of String)
             Get
                 Return CType(Properties("ObjectName"), ReflectionMemberProperty(Of String))
@@ -443,7 +443,7 @@ Namespace Model.Configuration.IP.EnOcean
 
             If IsDeviceIdentifierAlreadyInUse() Then
                 ' Duplicate identifiers are reported as Fatal, unlike the other validation errors.
-                Throw New InvalidConfigurationException("More than one EnOcean devices are using the same identifier.", Nothing, ErrorSeverity.Fatal)
+                Throw New InvalidConfigurationException("More than one EnOcean devices are using the same identifier.", Nothing, ErrorSeverity.Critical)
             End If
         End Sub
 

@@ -20,7 +20,7 @@ Namespace Model.Configuration.IP.EnOcean
     <Serializable> _
     <ObjectXmlWriter(GetType(EnOceanPointXmlWriter))> _
     <XmlElementName("Point")> _
-    <DefaultName(DefaultPointName)> _
+    <DefaultName(EnOceanPoint.DefaultPointName)> _
     Public Class EnOceanPoint : Inherits [Shared].Properties.Component
 
 #Region "PROPERTIES"

@@ -41,7 +41,7 @@ Namespace Model.Compilation.IP.MBus
                 Dim device = CType(node.Block, MBusDevice)
                 Dim resource = CType(device.IndexProperty.Resource, Configuration.IP.MBus.MBusDeviceResource)
 
-                If generationMode = InstructionGenerationMode.InputsBlockProcessing Then
+                If generationMode = InstructionGenerationMode.WriteValue Then
                     ' The device index is placed in the upper 16 bits, and the trigger is written
                     ' with literal 278 as a 2-byte parameter.
                     If port Is device.TriggerInput Then
@@ -51,12 +51,12 @@ Namespace Model.Compilation.IP.MBus
                                                                              New IPDataParameter(resource.Index << 16)))
 
                         ' Perform the device write
-                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Write,
+                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PopDevice,
                                                                              "Write M-Bus device " & resource.Index & " trigger",
                                                                              New LiteralParameter(278, 2)))
                     End If
 
-                ElseIf generationMode = InstructionGenerationMode.ReadOnly Then
+                ElseIf generationMode = InstructionGenerationMode.ReadValue Then
 
                     ' When several points match exactly, the first one in the list is used.
                     Dim targetPoint = resource.Points.Value.FirstOrDefault(pointPortNameMatches)
@@ -99,16 +99,16 @@ Namespace Model.Compilation.IP.MBus
                     ' ending reads the point value.
                     If port.Name.EndsWith(MBusDevice.UpdatePortNameEnding) Then
                         ' The update port was requested.
-                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Read,
+                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice,
                                                                              "Read the Update flag of M-Bus Point " & targetPoint.Name.Value,
                                                                              New LiteralParameter(&H115, 2)))
                     ElseIf port.Name.EndsWith(MBusDevice.StatusPortNameEnding) Then
                         ' The status port was requested.
-                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Read,
+                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice,
                                                                              "Read the Status flag of M-Bus Point " & targetPoint.Name.Value,
                                                                              New LiteralParameter(&H114, 2)))
                     Else
-                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Read,
+                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice,
                                                                              "Read the value of M-Bus Point " & targetPoint.Name.Value,
                                                                              New LiteralParameter(&H113, 2)))
 

@@ -116,7 +116,7 @@ Namespace Model.Configuration.IP.MBus
                 parameters.CommunicationSpeeds.Value = MBusSerialSpeedToFlag(resource.Speed.Value)
                 ' The handler only sets a flag, which the wait loop below polls.
                 AddHandler discoveryManager.DiscoveryStateChanged, Sub(sender As Object, e As MBusDiscoveryStateChangedEventArgs)
-                                                                       If e.State = MBusDiscoveryState.Ended OrElse
+                                                                       If e.State = MBusDiscoverState.Idle OrElse
                                                                           e.Percentage >= 100 Then
                                                                            discoveryCompleted = True
                                                                        End If

@@ -45,7 +45,7 @@ Namespace Model.Configuration.IP.MBus
 		<Category("General")> _
 		<DisplayName("Object name")> _
 		<SerializableProperty(False)> _
-		<XmlElementName("Name")> _
+		<[Shared].Properties.XmlElementName("Name")> _
 		Public Overridable ReadOnly Property ObjectName As ReflectionMemberProperty(Of String)
 			Get
 				Return MyBase.Properties("ObjectName")
@@ -64,7 +64,7 @@ Namespace Model.Configuration.IP.MBus
 
 		<DisplayName("Addressing Mode")> _
 		<Category("M-Bus")> _
-		<DefaultValue(MBusDeviceAddressingMode.Primary)> _
+		<DefaultValue(MBusDeviceAddressingMode.PrimaryAddress)> _
 		<XmlVisible(False)> _
 		Public ReadOnly Property AddressingMode As GenericProperty(Of MBusDeviceAddressingMode)
 			Get

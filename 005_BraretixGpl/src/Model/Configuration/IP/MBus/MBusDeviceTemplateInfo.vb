@@ -80,7 +80,7 @@ Namespace Model.Configuration.IP.MBus
                     Dim parseVifValue As Long
                     ' VIF is stored as hexadecimal text. If it does not parse, the property keeps
                     ' its default. Example: "1A" gives 26.
-                    If NumericRepresentationHelper.TryParseNumber(vifStr, NumericRepresentation.Hexa, parseVifValue) Then
+                    If NumericRepresentationHelper.TryParseNumber(vifStr, NumericRepresentation.Hexadecimal, parseVifValue) Then
                         If parseVifValue > &HFFL Then
                             point.Vif.Value = CByte(vifStr)
                         Else
@@ -141,7 +141,7 @@ Namespace Model.Configuration.IP.MBus
 
                 ' Written as hexadecimal so LoadFromNode can parse it back with the same
                 ' representation.
-                XmlTools.SetAttributeValue(point.Vif.Name, pointNode, NumericRepresentationHelper.NumberToString(point.Vif.Value, NumericRepresentation.Hexa))
+                XmlTools.SetAttributeValue(point.Vif.Name, pointNode, NumericRepresentationHelper.NumberToString(point.Vif.Value, NumericRepresentation.Hexadecimal))
 
                 XmlTools.SetAttributeValue(point.Unit.Name, pointNode, point.Unit.Value)
                 XmlTools.SetAttributeValue(point.AdditionalInfo.Name, pointNode, point.AdditionalInfo.Value)

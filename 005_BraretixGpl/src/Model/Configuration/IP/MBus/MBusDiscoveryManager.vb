@@ -38,9 +38,9 @@ Namespace Model.Configuration.IP.MBus
       '' Discovery
       Private m_CancellationTokenSource As CancellationTokenSource
       Private m_CancellationToken As CancellationToken
-      Private m_Task As Task
+      Private m_Task As Tasks.Task
 
-      Private m_Log As Logger = LogManager.GetLogger(Logging.MBus.LoggerNameProvider.Discovery)
+      Private m_Log As Logger = LogManager.GetLogger(Gpl.Logging.MBus.LoggerNameProvider.Discovery)
       Protected Property Logger As Logger = LogManager.GetLogger("MBusDiscoveryManager")
 
       Public Overridable ReadOnly Property MBusDeviceInfoType As Type
@@ -70,7 +70,7 @@ Namespace Model.Configuration.IP.MBus
             m_CancellationTokenSource = New CancellationTokenSource()
             m_CancellationToken = m_CancellationTokenSource.Token
             ' If the token is cancelled before the task starts, the worker never runs.
-            m_Task = Task.Factory.StartNew(Sub() worker(), m_CancellationToken)
+            m_Task = Tasks.Task.Factory.StartNew(Sub() worker(), m_CancellationToken)
             m_Task.ContinueWith(Sub(a)
                                    DisposeTask()
                                 End Sub)
@@ -213,7 +213,7 @@ Namespace Model.Configuration.IP.MBus
 
                ' A cancelled delay throws an OperationCanceledException, so a stop interrupts the
                ' wait at once instead of after a full second.
-               Task.Delay(1000, m_CancellationToken).GetAwaiter().GetResult()
+               Tasks.Task.Delay(1000, m_CancellationToken).GetAwaiter().GetResult()
 
                jobState = GetJobState(jobId)
                m_CancellationToken.ThrowIfCancellationRequested()
@@ -323,7 +323,7 @@ Namespace Model.Configuration.IP.MBus
 
                OnDiscoveryStateChanged(New MBusDiscoveryStateChangedEventArgs() With {.State = MBusDiscoverState.InProgress, .Percentage = jobState.Progress.Value})
 
-               Task.Delay(1000, m_CancellationToken).GetAwaiter().GetResult()
+               Tasks.Task.Delay(1000, m_CancellationToken).GetAwaiter().GetResult()
 
                jobState = GetJobState(jobId)
                m_CancellationToken.ThrowIfCancellationRequested()

@@ -29,7 +29,7 @@ Namespace Model.Configuration.IP.MBus
 
 #Region " Properties "
 
-      Public Overrides ReadOnly Property Name() As GenericProperty(Of String)
+      Public Overrides ReadOnly Property Name() As GenericProperty(Of String) Implements IIPPointComponent.Name
          Get
             Return MyBase.Name
          End Get
@@ -47,7 +47,7 @@ Namespace Model.Configuration.IP.MBus
          End Get
       End Property
 
-      Public ReadOnly Property Id() As GenericProperty(Of Integer)
+      Public ReadOnly Property Id() As GenericProperty(Of Integer) Implements IIPPointComponent.Id
          Get
             Return Properties("Id")
          End Get
@@ -449,7 +449,7 @@ Namespace Model.Configuration.IP.MBus
          Dim result As New List(Of PropertyEnumMember)
          For Each item As MBusPointVif In System.Enum.GetValues(GetType(MBusPointVif))
             ' MBusPointVif.None is offered only when the standard VIF is supported.
-            If item <> MBusPointVif.None OrElse IsStandardVifSupported Then
+            If item <> MBusPointVif.Standard OrElse IsStandardVifSupported Then
                result.Add(New PropertyEnumMember(CDbl(item), EnumTools.GetEnumMemberDescription(GetType(MBusPointVif), item)))
             End If
          Next

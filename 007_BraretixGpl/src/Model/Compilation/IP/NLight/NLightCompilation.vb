@@ -48,12 +48,12 @@ Public Class NLightCompilation
             ' In Code mode the port is always written, whatever its name. The suffix cases apply
             ' only to reads. The write literal equals the literal used by the default read case,
             ' so the two must be changed together.
-            If generationMode = InstructionGenerationMode.Code Then
+            If generationMode = InstructionGenerationMode.WriteValue Then
                 'Push the Index 
-                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushLiteral, "Push " & objectIndex & " to specify the index of the element to write.", New IPDataParameter(objectIndex)))
+                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & objectIndex & " to specify the index of the element to write.", New IPDataParameter(objectIndex)))
 
                 'write the element
-                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.WriteAnyProperty, "Write the value of NLight object " & objectName, New LiteralParameter(228, 2)))
+                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PopDevice, "Write the value of NLight object " & objectName, New LiteralParameter(228, 2)))
 
             Else
                 ' Select Case True runs the first case whose condition is true. NumberOutput is
@@ -64,55 +64,55 @@ Public Class NLightCompilation
                     ' property. It does not depend on the object's sync status.
                     Case port Is device.NumberOutput
                         'Push the index to the stack the Index 
-                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushLiteral, "Push " & device.Index + 1 & " to specify the index of the element to read.", New IPDataParameter(device.Index + 1)))
+                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & device.Index + 1 & " to specify the index of the element to read.", New IPDataParameter(device.Index + 1)))
                     ' This branch tests bit 3 of the status flags: shift right by 3, then mask
                     ' with 1. For example, flags of 10 (binary 1010) give 10 >> 3 = 1, and 1 And 1
                     ' = 1, so the port reads 1. The "Shift the flags to read the Fault" text is an
                     ' instruction label only and does not change the shift count.
                     Case port.Name.EndsWith("OutOfService")
                         'Push the Index 
-                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushLiteral, "Push " & objectIndex & " to specify the index of the element to read.", New IPDataParameter(objectIndex)))
+                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & objectIndex & " to specify the index of the element to read.", New IPDataParameter(objectIndex)))
 
                         ' Read the Status Flags
-                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.ReadAnyProperty, "Read the StatusFlags of NLight object " & objectName, New LiteralParameter(230, 2)))
+                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the StatusFlags of NLight object " & objectName, New LiteralParameter(230, 2)))
                         ' Shift by 3 bits (right)
-                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushLiteral, "Push 3 to specify the number of bits to shift.", New IPDataParameter(3)))
-                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.BinaryShiftRight, "Shift the flags to read the Fault"))
-                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushLiteral, "Push 1 to mask the bit.", New IPDataParameter(1)))
-                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.BinaryLogicalAnd, "Mask the bit."))
+                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push 3 to specify the number of bits to shift.", New IPDataParameter(3)))
+                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.BitShiftRight, "Shift the flags to read the Fault"))
+                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push 1 to mask the bit.", New IPDataParameter(1)))
+                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.BitwiseAnd, "Mask the bit."))
                     ' This branch tests bit 1 of the same flags: shift right by 1, then mask with
                     ' 1. For example, flags of 10 give 10 >> 1 = 5, and 5 And 1 = 1. Suffixes are
                     ' tested in order and the first match wins, so a new case must go above any
                     ' suffix that could also match its port name.
                     Case port.Name.EndsWith("Fault")
                         'Push the Index 
-                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushLiteral, "Push " & objectIndex & " to specify the index of the element to read.", New IPDataParameter(objectIndex)))
+                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & objectIndex & " to specify the index of the element to read.", New IPDataParameter(objectIndex)))
 
                         ' Read the Status Flags
-                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.ReadAnyProperty, "Read the StatusFlags of NLight object " & objectName, New LiteralParameter(230, 2)))
+                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the StatusFlags of NLight object " & objectName, New LiteralParameter(230, 2)))
                         ' Shift by 1 bit (right)
-                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushLiteral, "Push 1 to specify the number of bits to shift.", New IPDataParameter(1)))
-                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.BinaryShiftRight, "Shift the flags to read the Fault"))
-                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushLiteral, "Push 1 to mask the bit.", New IPDataParameter(1)))
-                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.BinaryLogicalAnd, "Mask the bit."))
+                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push 1 to specify the number of bits to shift.", New IPDataParameter(1)))
+                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.BitShiftRight, "Shift the flags to read the Fault"))
+                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push 1 to mask the bit.", New IPDataParameter(1)))
+                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.BitwiseAnd, "Mask the bit."))
                     Case port.Name.EndsWith("Reliability")
                         'Push the Index 
-                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushLiteral, "Push " & objectIndex & " to specify the index of the element to read.", New IPDataParameter(objectIndex)))
+                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & objectIndex & " to specify the index of the element to read.", New IPDataParameter(objectIndex)))
 
                         'read the element
-                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.ReadAnyProperty, "Read the Reliability of NLight object " & objectName, New LiteralParameter(231, 2)))
+                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the Reliability of NLight object " & objectName, New LiteralParameter(231, 2)))
                     Case port.Name.EndsWith("Update")
                         'Push the Index 
-                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushLiteral, "Push " & objectIndex & " to specify the index of the element to read.", New IPDataParameter(objectIndex)))
+                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & objectIndex & " to specify the index of the element to read.", New IPDataParameter(objectIndex)))
 
                         'read the element
-                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.ReadAnyProperty, "Read the Update of NLight object " & objectName, New LiteralParameter(232, 2)))
+                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the Update of NLight object " & objectName, New LiteralParameter(232, 2)))
                     Case Else
                         'Push the Index 
-                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushLiteral, "Push " & objectIndex & " to specify the index of the element to read.", New IPDataParameter(objectIndex)))
+                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & objectIndex & " to specify the index of the element to read.", New IPDataParameter(objectIndex)))
 
                         'read the element
-                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.ReadAnyProperty, "Read the value of NLight object " & objectName, New LiteralParameter(228, 2)))
+                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the value of NLight object " & objectName, New LiteralParameter(228, 2)))
                 End Select
             End If
         End If
@@ -133,60 +133,60 @@ Public Class NLightCompilation
             Dim nLightObject = resource.GetObject(objectName)
             ' This has the same one-based index and -1 fallback as the device.
             Dim objectIndex = If(nLightObject IsNot Nothing AndAlso nLightObject.InSyncStatusProperty.Value = NLightConfigurationInSyncStatus.InSync, nLightObject.Index + 1, -1)
-            If generationMode = InstructionGenerationMode.Code Then
+            If generationMode = InstructionGenerationMode.WriteValue Then
                 'Push the Index 
-                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushLiteral, "Push " & objectIndex & " to specify the index of the element to write.", New IPDataParameter(objectIndex)))
+                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & objectIndex & " to specify the index of the element to write.", New IPDataParameter(objectIndex)))
 
                 'write the element
-                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.WriteAnyProperty, "Write the value of NLight object " & objectName, New LiteralParameter(240, 2)))
+                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PopDevice, "Write the value of NLight object " & objectName, New LiteralParameter(240, 2)))
             Else
                 ' The cases are tested in order and the first match wins.
                 Select Case True
                     Case port Is profile.NumberOutput
                         'Push the index to the stack the Index 
-                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushLiteral, "Push " & profile.Index + 1 & " to specify the index of the element to read.", New IPDataParameter(profile.Index + 1)))
+                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & profile.Index + 1 & " to specify the index of the element to read.", New IPDataParameter(profile.Index + 1)))
                     ' Out of service is bit 3 of the status flags.
                     Case port.Name.EndsWith("OutOfService")
                         'Push the Index 
-                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushLiteral, "Push " & objectIndex & " to specify the index of the element to read.", New IPDataParameter(objectIndex)))
+                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & objectIndex & " to specify the index of the element to read.", New IPDataParameter(objectIndex)))
 
                         ' Read the Status Flags
-                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.ReadAnyProperty, "Read the StatusFlags of NLight object " & objectName, New LiteralParameter(242, 2)))
+                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the StatusFlags of NLight object " & objectName, New LiteralParameter(242, 2)))
                         ' Shift by 3 bits (right)
-                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushLiteral, "Push 3 to specify the number of bits to shift.", New IPDataParameter(3)))
-                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.BinaryShiftRight, "Shift the flags to read the Fault"))
-                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushLiteral, "Push 1 to mask the bit.", New IPDataParameter(1)))
-                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.BinaryLogicalAnd, "Mask the bit."))
+                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push 3 to specify the number of bits to shift.", New IPDataParameter(3)))
+                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.BitShiftRight, "Shift the flags to read the Fault"))
+                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push 1 to mask the bit.", New IPDataParameter(1)))
+                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.BitwiseAnd, "Mask the bit."))
                     ' Fault is bit 1 of the status flags.
                     Case port.Name.EndsWith("Fault")
                         'Push the Index 
-                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushLiteral, "Push " & objectIndex & " to specify the index of the element to read.", New IPDataParameter(objectIndex)))
+                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & objectIndex & " to specify the index of the element to read.", New IPDataParameter(objectIndex)))
 
                         ' Read the Status Flags
-                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.ReadAnyProperty, "Read the StatusFlags of NLight object " & objectName, New LiteralParameter(242, 2)))
+                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the StatusFlags of NLight object " & objectName, New LiteralParameter(242, 2)))
                         ' Shift by 1 bit (right)
-                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushLiteral, "Push 1 to specify the number of bits to shift.", New IPDataParameter(1)))
-                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.BinaryShiftRight, "Shift the flags to read the Fault"))
-                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushLiteral, "Push 1 to mask the bit.", New IPDataParameter(1)))
-                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.BinaryLogicalAnd, "Mask the bit."))
+                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push 1 to specify the number of bits to shift.", New IPDataParameter(1)))
+                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.BitShiftRight, "Shift the flags to read the Fault"))
+                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push 1 to mask the bit.", New IPDataParameter(1)))
+                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.BitwiseAnd, "Mask the bit."))
                     Case port.Name.EndsWith("Reliability")
                         'Push the Index 
-                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushLiteral, "Push " & objectIndex & " to specify the index of the element to read.", New IPDataParameter(objectIndex)))
+                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & objectIndex & " to specify the index of the element to read.", New IPDataParameter(objectIndex)))
 
                         'read the element
-                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.ReadAnyProperty, "Read the Reliability of NLight object " & objectName, New LiteralParameter(243, 2)))
+                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the Reliability of NLight object " & objectName, New LiteralParameter(243, 2)))
                     Case port.Name.EndsWith("Update")
                         'Push the Index 
-                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushLiteral, "Push " & objectIndex & " to specify the index of the element to read.", New IPDataParameter(objectIndex)))
+                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & objectIndex & " to specify the index of the element to read.", New IPDataParameter(objectIndex)))
 
                         'read the element
-                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.ReadAnyProperty, "Read the Update of NLight object " & objectName, New LiteralParameter(244, 2)))
+                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the Update of NLight object " & objectName, New LiteralParameter(244, 2)))
                     Case Else
                         'Push the Index 
-                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushLiteral, "Push " & objectIndex & " to specify the index of the element to read.", New IPDataParameter(objectIndex)))
+                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & objectIndex & " to specify the index of the element to read.", New IPDataParameter(objectIndex)))
 
                         'read the element
-                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.ReadAnyProperty, "Read the value of NLight object " & objectName, New LiteralParameter(240, 2)))
+                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the value of NLight object " & objectName, New LiteralParameter(240, 2)))
                 End Select
             End If
         End If
@@ -207,60 +207,60 @@ Public Class NLightCompilation
             Dim nLightObject = resource.GetObject(objectName)
             ' This has the same one-based index and -1 fallback as the device.
             Dim objectIndex = If(nLightObject IsNot Nothing AndAlso nLightObject.InSyncStatusProperty.Value = NLightConfigurationInSyncStatus.InSync, nLightObject.Index + 1, -1)
-            If generationMode = InstructionGenerationMode.Code Then
+            If generationMode = InstructionGenerationMode.WriteValue Then
                 'Push the Index 
-                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushLiteral, "Push " & objectIndex & " to specify the index of the element to write.", New IPDataParameter(objectIndex)))
+                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & objectIndex & " to specify the index of the element to write.", New IPDataParameter(objectIndex)))
 
                 'write the element
-                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.WriteAnyProperty, "Write the value of NLight object " & objectName, New LiteralParameter(283, 2)))
+                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PopDevice, "Write the value of NLight object " & objectName, New LiteralParameter(283, 2)))
             Else
                 ' The cases are tested in order and the first match wins.
                 Select Case True
                     Case port Is channel.NumberOutput
                         'Push the index to the stack the Index 
-                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushLiteral, "Push " & channel.Index + 1 & " to specify the index of the element to read.", New IPDataParameter(channel.Index + 1)))
+                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & channel.Index + 1 & " to specify the index of the element to read.", New IPDataParameter(channel.Index + 1)))
                     ' Out of service is bit 3 of the status flags.
                     Case port.Name.EndsWith("OutOfService")
                         'Push the Index 
-                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushLiteral, "Push " & objectIndex & " to specify the index of the element to read.", New IPDataParameter(objectIndex)))
+                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & objectIndex & " to specify the index of the element to read.", New IPDataParameter(objectIndex)))
 
                         ' Read the Status Flags
-                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.ReadAnyProperty, "Read the StatusFlags of NLight object " & objectName, New LiteralParameter(285, 2)))
+                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the StatusFlags of NLight object " & objectName, New LiteralParameter(285, 2)))
                         ' Shift by 3 bits (right)
-                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushLiteral, "Push 3 to specify the number of bits to shift.", New IPDataParameter(3)))
-                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.BinaryShiftRight, "Shift the flags to read the Fault"))
-                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushLiteral, "Push 1 to mask the bit.", New IPDataParameter(1)))
-                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.BinaryLogicalAnd, "Mask the bit."))
+                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push 3 to specify the number of bits to shift.", New IPDataParameter(3)))
+                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.BitShiftRight, "Shift the flags to read the Fault"))
+                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push 1 to mask the bit.", New IPDataParameter(1)))
+                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.BitwiseAnd, "Mask the bit."))
                     ' Fault is bit 1 of the status flags.
                     Case port.Name.EndsWith("Fault")
                         'Push the Index 
-                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushLiteral, "Push " & objectIndex & " to specify the index of the element to read.", New IPDataParameter(objectIndex)))
+                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & objectIndex & " to specify the index of the element to read.", New IPDataParameter(objectIndex)))
 
                         ' Read the Status Flags
-                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.ReadAnyProperty, "Read the StatusFlags of NLight object " & objectName, New LiteralParameter(285, 2)))
+                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the StatusFlags of NLight object " & objectName, New LiteralParameter(285, 2)))
                         ' Shift by 1 bit (right)
-                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushLiteral, "Push 1 to specify the number of bits to shift.", New IPDataParameter(1)))
-                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.BinaryShiftRight, "Shift the flags to read the Fault"))
-                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushLiteral, "Push 1 to mask the bit.", New IPDataParameter(1)))
-                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.BinaryLogicalAnd, "Mask the bit."))
+                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push 1 to specify the number of bits to shift.", New IPDataParameter(1)))
+                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.BitShiftRight, "Shift the flags to read the Fault"))
+                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push 1 to mask the bit.", New IPDataParameter(1)))
+                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.BitwiseAnd, "Mask the bit."))
                     Case port.Name.EndsWith("Reliability")
                         'Push the Index 
-                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushLiteral, "Push " & objectIndex & " to specify the index of the element to read.", New IPDataParameter(objectIndex)))
+                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & objectIndex & " to specify the index of the element to read.", New IPDataParameter(objectIndex)))
 
                         'read the element
-                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.ReadAnyProperty, "Read the Reliability of NLight object " & objectName, New LiteralParameter(286, 2)))
+                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the Reliability of NLight object " & objectName, New LiteralParameter(286, 2)))
                     Case port.Name.EndsWith("Update")
                         'Push the Index 
-                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushLiteral, "Push " & objectIndex & " to specify the index of the element to read.", New IPDataParameter(objectIndex)))
+                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & objectIndex & " to specify the index of the element to read.", New IPDataParameter(objectIndex)))
 
                         'read the element
-                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.ReadAnyProperty, "Read the Update of NLight object " & objectName, New LiteralParameter(287, 2)))
+                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the Update of NLight object " & objectName, New LiteralParameter(287, 2)))
                     Case Else
                         'Push the Index 
-                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushLiteral, "Push " & objectIndex & " to specify the index of the element to read.", New IPDataParameter(objectIndex)))
+                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & objectIndex & " to specify the index of the element to read.", New IPDataParameter(objectIndex)))
 
                         'read the element
-                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.ReadAnyProperty, "Read the value of NLight object " & objectName, New LiteralParameter(283, 2)))
+                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the value of NLight object " & objectName, New LiteralParameter(283, 2)))
                 End Select
             End If
         End If
@@ -309,49 +309,49 @@ Public Class NLightCompilation
             End If
 
             'Push the index to the stack 
-            compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushLiteral, "Push 100 to specify the nLight channel multiplier.", New IPDataParameter(100)))
-            compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Multiply, "Compute the nLight channel offset"))
-            compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushLiteral, "Push " & baseObjectIdentifier & " to specify the offset of all nLight channels.", New IPDataParameter(baseObjectIdentifier)))
-            compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Add, "Compute the rebased nLight channel offset"))
-            compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushLiteral, "Push " & objectOffset & " to specify the offset of " & objectName & " object.", New IPDataParameter(objectOffset)))
-            compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Add, "Compute the " & objectName & " object number"))
+            compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push 100 to specify the nLight channel multiplier.", New IPDataParameter(100)))
+            compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Multiplication, "Compute the nLight channel offset"))
+            compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & baseObjectIdentifier & " to specify the offset of all nLight channels.", New IPDataParameter(baseObjectIdentifier)))
+            compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Addition, "Compute the rebased nLight channel offset"))
+            compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & objectOffset & " to specify the offset of " & objectName & " object.", New IPDataParameter(objectOffset)))
+            compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Addition, "Compute the " & objectName & " object number"))
 
             ' The computed object number is the index operand for both the write and every read,
             ' so it is pushed before the mode is checked. Unlike the other blocks, no one-based
             ' index or sync check is involved.
-            If generationMode = InstructionGenerationMode.Code Then
+            If generationMode = InstructionGenerationMode.WriteValue Then
                 'write the element
-                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.WriteAnyProperty, "Write the value of " & objectName & "NLight object", New LiteralParameter(283, 2)))
+                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PopDevice, "Write the value of " & objectName & "NLight object", New LiteralParameter(283, 2)))
 
             Else
                 Select Case True
                     ' This branch tests bit 3 of the status flags, as for the non-generic blocks.
                     Case port.Name.EndsWith("OutOfService")
                         ' Read the Status Flags
-                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.ReadAnyProperty, "Read the StatusFlags of " & objectName & " NLight object", New LiteralParameter(285, 2)))
+                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the StatusFlags of " & objectName & " NLight object", New LiteralParameter(285, 2)))
                         ' Shift by 3 bits (right)
-                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushLiteral, "Push 3 to specify the number of bits to shift.", New IPDataParameter(3)))
-                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.BinaryShiftRight, "Shift the flags to read the Fault"))
-                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushLiteral, "Push 1 to mask the bit.", New IPDataParameter(1)))
-                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.BinaryLogicalAnd, "Mask the bit."))
+                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push 3 to specify the number of bits to shift.", New IPDataParameter(3)))
+                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.BitShiftRight, "Shift the flags to read the Fault"))
+                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push 1 to mask the bit.", New IPDataParameter(1)))
+                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.BitwiseAnd, "Mask the bit."))
                     ' This branch tests bit 1 of the status flags, as for the non-generic blocks.
                     Case port.Name.EndsWith("Fault")
                         ' Read the Status Flags
-                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.ReadAnyProperty, "Read the StatusFlags of " & objectName & " NLight object", New LiteralParameter(285, 2)))
+                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the StatusFlags of " & objectName & " NLight object", New LiteralParameter(285, 2)))
                         ' Shift by 1 bit (right)
-                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushLiteral, "Push 1 to specify the number of bits to shift.", New IPDataParameter(1)))
-                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.BinaryShiftRight, "Shift the flags to read the Fault"))
-                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushLiteral, "Push 1 to mask the bit.", New IPDataParameter(1)))
-                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.BinaryLogicalAnd, "Mask the bit."))
+                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push 1 to specify the number of bits to shift.", New IPDataParameter(1)))
+                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.BitShiftRight, "Shift the flags to read the Fault"))
+                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push 1 to mask the bit.", New IPDataParameter(1)))
+                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.BitwiseAnd, "Mask the bit."))
                     Case port.Name.EndsWith("Reliability")
                         'read the element
-                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.ReadAnyProperty, "Read the Reliability of " & objectName & " NLight object", New LiteralParameter(286, 2)))
+                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the Reliability of " & objectName & " NLight object", New LiteralParameter(286, 2)))
                     Case port.Name.EndsWith("Update")
                         'read the element
-                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.ReadAnyProperty, "Read the Update of " & objectName & " NLight object", New LiteralParameter(287, 2)))
+                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the Update of " & objectName & " NLight object", New LiteralParameter(287, 2)))
                     Case Else
                         'read the element
-                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.ReadAnyProperty, "Read the value of " & objectName & " NLight object", New LiteralParameter(283, 2)))
+                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the value of " & objectName & " NLight object", New LiteralParameter(283, 2)))
                 End Select
             End If
         End If

@@ -126,7 +126,7 @@ Namespace Model.Configuration.IP.NLight
 
         <Category("Selection")>
         <DisplayName("Device ID")>
-        <XmlElementName("HexID")>
+        <[Shared].Properties.XmlElementName("HexID")>
         <DefaultValue("00000000")>
         <MaxLength(8)>
         <CustomValidator("OnValidateGatewayId")>
@@ -151,7 +151,7 @@ Namespace Model.Configuration.IP.NLight
 
         <Category("Selection")>
         <DisplayName("Zone (port)")>
-        <XmlElementName("ZoneID")>
+        <[Shared].Properties.XmlElementName("ZoneID")>
         <DefaultValue(1)>
         Public ReadOnly Property ZoneId As GenericProperty(Of Integer)
             Get

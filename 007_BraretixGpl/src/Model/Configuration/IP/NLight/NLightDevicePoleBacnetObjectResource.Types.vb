@@ -37,7 +37,7 @@ Namespace Model.Configuration.IP.NLight
             End Get
         End Property
 
-        Public Overrides ReadOnly Property ObjectType() As Network.Data.Bacnet.ObjectType
+        Public Overrides ReadOnly Property ObjectType() As Braretix.Network.Data.Bacnet.ObjectType
             Get
                 Return Network.Data.Bacnet.ObjectType.AnalogInput
             End Get

@@ -73,7 +73,7 @@ Namespace Model.Configuration.IP.NLight
 
         <DisplayName("Profile name")>
         <Category("Selection")>
-        <XmlElementName("Label")>
+        <[Shared].Properties.XmlElementName("Label")>
         <Reportable(True)>
         Public ReadOnly Property ProfileName As GenericProperty(Of String)
             Get
@@ -84,7 +84,7 @@ Namespace Model.Configuration.IP.NLight
         <Category("nLight Properties")>
         <DisplayName("Gateway")>
         <Operational(False)>
-        <XmlElementName("Model")>
+        <[Shared].Properties.XmlElementName("Model")>
         Public ReadOnly Property GatewayIdentifier As GenericProperty(Of String)
             Get
                 Return Properties.Item("GatewayIdentifier")
@@ -96,7 +96,7 @@ Namespace Model.Configuration.IP.NLight
         <ReadOnlyProperty(True)>
         <SerializableProperty(False)>
         <Operational(False)>
-        <XmlElementName("HexID")>
+        <[Shared].Properties.XmlElementName("HexID")>
         Public ReadOnly Property UniqueIdentifier As GenericProperty(Of String)
             Get
                 Return Properties.Item("UniqueIdentifier")

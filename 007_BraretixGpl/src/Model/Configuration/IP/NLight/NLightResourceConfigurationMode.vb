@@ -5,5 +5,6 @@ Namespace Model.Configuration.IP.NLight
     Public Enum NLightResourceConfigurationMode
         Manual = 0
         Auto
+        Simplified
     End Enum
 End Namespace

@@ -42,7 +42,7 @@ Public Class ByteLightCompilation
 			Return
 		End If
 
-       If (generationMode = InstructionGenerationMode.WriteProperty) Then
+       If (generationMode = InstructionGenerationMode.WriteValue) Then
 			' Select Case True with Is compares port references, and the first matching case wins.
 			Select Case True
 				Case port Is block.InputInput
@@ -52,7 +52,7 @@ Public Class ByteLightCompilation
 					' that uses it. Input and Out share literal 198: Input writes it with
 					' priority, Out reads it. Feedback, Broadcast and Alarm Inhibit use plain
 					' WriteProperty.
-					compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.WritePropertyWithPriority, "Write the Input value.", New InstructionParameter() {New LiteralParameter(198, 2)}))
+					compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PopDeviceWithPriority, "Write the Input value.", New InstructionParameter() {New LiteralParameter(198, 2)}))
 				' The Priority port emits no instructions of its own. If Input is not connected,
 				' an error is reported on the Input port and compilation of this port stops.
 				Case port Is block.PriorityInput
@@ -62,24 +62,24 @@ Public Class ByteLightCompilation
 					End If
 				Case port Is block.FeedbackInput
 					compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & block.Index & " to specify the index of the element to read.", New InstructionParameter() {New IPDataParameter(block.Index)}))
-					compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.WriteProperty, "Write the Feedback Input", New InstructionParameter() {New LiteralParameter(204, 2)}))
+					compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PopDevice, "Write the Feedback Input", New InstructionParameter() {New LiteralParameter(204, 2)}))
 				Case port Is block.TriggerTrendLogInput
 					' CType throws if the block's resource is not a BacnetIPObjectResource. The
 					' shared IPCompilation helper builds the trend log instructions.
 					IPCompilation.GenerateTriggerTrendLogInstructions(compiler, node, port, CType(block.IndexProperty.Resource, BacnetIPObjectResource).GetTrendLogResource())
               Case port Is block.TriggerBroadcastInput
                   compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & block.Index & " to specify the index of the element to write.", New InstructionParameter() {New IPDataParameter(block.Index)}))
-                  compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.WriteProperty, "Writes the hardware output value broadcast trigger", New InstructionParameter() {New LiteralParameter(203, 2)}))
+                  compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PopDevice, "Writes the hardware output value broadcast trigger", New InstructionParameter() {New LiteralParameter(203, 2)}))
               Case port Is block.AlarmInhibitInput
                   compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & block.Index & " to specify the index of the element to write.", New InstructionParameter() {New IPDataParameter(block.Index)}))
-                  compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.WriteProperty, "Writes the bytelight group alarm inhibit value", New InstructionParameter() {New LiteralParameter(205, 2)}))
+                  compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PopDevice, "Writes the bytelight group alarm inhibit value", New InstructionParameter() {New LiteralParameter(205, 2)}))
           End Select
        Else
           Select Case True
               Case port Is block.OutOutput
                   'Add instructions to read the value of this port on the property
                   compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & block.Index & " to specify the index of the element to read.", New InstructionParameter() {New IPDataParameter(block.Index)}))
-                  compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.ReadProperty, "Read the Output value.", New InstructionParameter() {New LiteralParameter(198, 2)}))
+                  compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the Output value.", New InstructionParameter() {New LiteralParameter(198, 2)}))
               Case port Is block.NumberOutput
                   ' The Number output pushes the constant Index + 1 and reads nothing. Because +
                   ' binds tighter than &, Index 5 yields 6 in both the value and the text.
@@ -90,40 +90,40 @@ Public Class ByteLightCompilation
                   ' OutOfService, Fault and InAlarm all read literal 199 and differ only in the
                   ' shift count. Each shifts one bit down to position 0, then ANDs with 1 to get 0
                   ' or 1.
-                  compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.ReadProperty, "Read the StatusFlags of the Hardware Output", New InstructionParameter() {New LiteralParameter(199, 2)}))
+                  compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the StatusFlags of the Hardware Output", New InstructionParameter() {New LiteralParameter(199, 2)}))
                   compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & 3 & " to specify the number of bits to shift.", New InstructionParameter() {New IPDataParameter(3)}))
                   ' Shift by 3. Example: flags 10 (binary 1010) >> 3 = 1, and 1 And 1 = 1.
-                  compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.ShiftRight, "Shift the flags to read the OutOfService", New InstructionParameter() {}))
+                  compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.BitShiftRight, "Shift the flags to read the OutOfService", New InstructionParameter() {}))
                   compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push 1 to mask the bit.", New InstructionParameter() {New IPDataParameter(1)}))
-                  compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.LogicalAnd, "Mask the bit.", New InstructionParameter() {}))
+                  compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.BitwiseAnd, "Mask the bit.", New InstructionParameter() {}))
               Case port Is block.ReliabilityOutput
                   'Add instructions to read the value of this port on the property
                   compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & block.Index & " to specify the index of the element to read.", New InstructionParameter() {New IPDataParameter(block.Index)}))
                   ' Reliability is read as is, with no shift or mask.
-                  compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.ReadProperty, "Read the Reliability of the Hardware Output", New InstructionParameter() {New LiteralParameter(201, 2)}))
+                  compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the Reliability of the Hardware Output", New InstructionParameter() {New LiteralParameter(201, 2)}))
               Case port Is block.FaultOutput
                   'Add instructions to read the value of this port on the property
                   compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & block.Index & " to specify the index of the element to read.", New InstructionParameter() {New IPDataParameter(block.Index)}))
-                  compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.ReadProperty, "Read the StatusFlags of the Hardware Output", New InstructionParameter() {New LiteralParameter(199, 2)}))
+                  compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the StatusFlags of the Hardware Output", New InstructionParameter() {New LiteralParameter(199, 2)}))
                   compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & 1 & " to specify the number of bits to shift.", New InstructionParameter() {New IPDataParameter(1)}))
                   ' Shift by 1. Example: flags 10 >> 1 = 5 (binary 101), and 5 And 1 = 1.
-                  compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.ShiftRight, "Shift the flags to read the Fault", New InstructionParameter() {}))
+                  compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.BitShiftRight, "Shift the flags to read the Fault", New InstructionParameter() {}))
                   compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push 1 to mask the bit.", New InstructionParameter() {New IPDataParameter(1)}))
-                  compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.LogicalAnd, "Mask the bit.", New InstructionParameter() {}))
+                  compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.BitwiseAnd, "Mask the bit.", New InstructionParameter() {}))
               Case port Is block.PriorityOutput
                   compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & block.Index & " to specify the index of the element to read.", New InstructionParameter() {New IPDataParameter(block.Index)}))
                   ' Priority is read from literal 202, which is separate from the 198 value.
-                  compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.ReadProperty, "Read the Priority value.", New InstructionParameter() {New LiteralParameter(202, 2)}))
+                  compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the Priority value.", New InstructionParameter() {New LiteralParameter(202, 2)}))
               Case port Is block.InAlarmOutput
                   'Add instructions to read the value of this port on the property
                   compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & block.Index & " to specify the index of the element to read.", New InstructionParameter() {New IPDataParameter(block.Index)}))
-                  compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.ReadProperty, "Read the StatusFlags of the ByteLight Group", New InstructionParameter() {New LiteralParameter(199, 2)}))
+                  compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the StatusFlags of the ByteLight Group", New InstructionParameter() {New LiteralParameter(199, 2)}))
                   compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & 0 & " to specify the number of bits to shift.", New InstructionParameter() {New IPDataParameter(0)}))
                   ' Shift by 0 leaves the flags unchanged, so only the mask acts. Example: 10 And
                   ' 1 = 0.
-                  compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.ShiftRight, "Shift the flags to read the InAlarm", New InstructionParameter() {}))
+                  compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.BitShiftRight, "Shift the flags to read the InAlarm", New InstructionParameter() {}))
                   compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push 1 to mask the bit.", New InstructionParameter() {New IPDataParameter(1)}))
-                  compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.LogicalAnd, "Mask the bit.", New InstructionParameter() {}))
+                  compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.BitwiseAnd, "Mask the bit.", New InstructionParameter() {}))
           End Select
       End If
     End Sub

@@ -119,7 +119,7 @@ Namespace Model.Configuration.IP.ByteLight
         <ComponentModel.Category("Alarm")> _
         <MergeInParent(True)> _
         <XmlElementName("")> _
-        Public ReadOnly Property AlarmProperty() As GenericProperty(Of BacnetIPAlarm)
+        Public ReadOnly Property AlarmProperty() As GenericProperty(Of BacnetIPAlarm) Implements IBacnetIPAlarmProvider.AlarmProperty
             Get
                 Return Properties("Alarm")
             End Get

@@ -35,7 +35,7 @@ End Sub
 	Public Overloads Overrides Function GetResourceTypeFromObjectIdentifier(ByVal identifier As ObjectIdentifier) As Type
     ' Only analog outputs with instance 20001 through 20999 map to ByteLight groups. The bounds
     ' are exclusive, so 20000 and 21000 return Nothing.
-    If identifier.ObjectType = ObjectType.Analog_output AndAlso identifier.InstanceId > 20000 AndAlso identifier.InstanceId < 21000 Then
+    If identifier.ObjectType = ObjectType.AnalogOutput AndAlso identifier.InstanceId > 20000 AndAlso identifier.InstanceId < 21000 Then
         Return GetType(ByteLightGroupResource)
     Else
       Return Nothing

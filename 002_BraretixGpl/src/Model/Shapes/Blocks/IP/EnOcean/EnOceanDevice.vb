@@ -68,14 +68,14 @@ Public Class EnOceanDevice
     ''' Shadows the base property to expose the "Index" LimitedResourceProperty added in
     ''' CreateProperties.
     ''' </summary>
-    Public Shadows ReadOnly Property IndexProperty As LimitedResourceProperty
+    Public Shadows ReadOnly Property IndexProperty As LimitedResourceProperty Implements ILimitedResource.IndexProperty
         Get
             Return CType(Properties("Index"), LimitedResourceProperty)
         End Get
     End Property
 
 
-    Public Shadows Property Index As Integer
+    Public Shadows Property Index As Integer Implements ILimitedResource.Index
         Get
             Return CInt(IndexProperty.Value)
         End Get
@@ -216,11 +216,11 @@ Public Class EnOceanDevice
         ' Update is added only when at least one point port exists. Old ports without a matching
         ' point are dropped.
         If OutputPorts.Count > 0 Then
-            OutputPorts.Add(New OutputPort(Me, UpdateOutputPortName, PortType.Information) With {.Format = New Formats.BooleanFormat(), .Visible = False})
+            OutputPorts.Add(New OutputPort(Me, UpdateOutputPortName, PortType.Information) With {.Format = New BooleanFormat(), .Visible = False})
         End If
 
         ' Create RSSI Port as last output port (visible = False)
-        Dim rssiOutputPort = New OutputPort(Me, RSSIOutputPortName, PortType.Information) With {.Format = New Formats.ConstantTextFormat("dBm"), .Visible = False}
+        Dim rssiOutputPort = New OutputPort(Me, RSSIOutputPortName, PortType.Information) With {.Format = New ConstantTextFormat("dBm"), .Visible = False}
         OutputPorts.Add(rssiOutputPort)
 
         state.Restore(Me)

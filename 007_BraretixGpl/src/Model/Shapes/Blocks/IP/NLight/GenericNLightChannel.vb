@@ -26,7 +26,7 @@ Namespace Model.Shapes.Blocks.IP.NLight
       Return Shape.GetBlockImage("nLight")
     End Function
 
-    Public Overrides ReadOnly Property Category As Shapes.Shape.BlockCategory
+    Public Overrides ReadOnly Property Category As Shapes.Blocks.BlockCategory
       Get
         Return BlockCategory.FieldInterface
       End Get

@@ -36,7 +36,7 @@ Namespace Model.Shapes.Blocks.IP.NLight
       Return Shape.GetBlockImage("nLight")
     End Function
 
-    Public Overrides ReadOnly Property Category As Shapes.Shape.BlockCategory
+    Public Overrides ReadOnly Property Category As Shapes.Blocks.BlockCategory
       Get
         Return BlockCategory.IPSecondary
       End Get
@@ -87,7 +87,7 @@ Namespace Model.Shapes.Blocks.IP.NLight
     <NonSerialized>
     Private m_StaticOutputPortCount As Integer
 
-    Public ReadOnly Property UseDynamicPortCreation As Boolean Implements ISelfResourceManageable.UseDynamicPortCreation
+    Public ReadOnly Property UseDynamicPortCreation As Boolean Implements IDynamicIOBlock.UseDynamicPortCreation
       Get
         ' This is always True, because all ports past Number come from the assigned resource.
         Return True
@@ -155,7 +155,7 @@ Namespace Model.Shapes.Blocks.IP.NLight
       RemoveDynamicPorts()
     End Sub
 
-    Public Sub UpdateContent(resource As Configuration.ConfigurableResource) Implements IResourceDrivenContent.AttachToResource
+    Public Sub UpdateContent(resource As Configuration.ConfigurableResource) Implements IResourceDrivenContent.UpdateContent
       ' The block state, minus connections, is captured before the ports are torn down and
       ' rebuilt, then restored once the new ports exist.
       Dim blockState = New BlockState(Me, BlockStateOptions.All And Not BlockStateOptions.Connections)

@@ -54,13 +54,13 @@ Namespace Model.Shapes.Blocks.IP.NLight
             End Get
         End Property
 
-        Public ReadOnly Property IndexProperty As LimitedResourceProperty
+        Public ReadOnly Property IndexProperty As LimitedResourceProperty Implements ILimitedResource.IndexProperty
             Get
                 Return Properties("Index")
             End Get
         End Property
 
-        Public Property Index As Integer
+        Public Property Index As Integer Implements ILimitedResource.Index
             Get
                 Return CInt(IndexProperty.Value)
             End Get
@@ -84,7 +84,7 @@ Namespace Model.Shapes.Blocks.IP.NLight
             End Set
         End Property
 
-        Public ReadOnly Property UseDynamicPortCreation As Boolean
+        Public ReadOnly Property UseDynamicPortCreation As Boolean Implements IDynamicIOBlock.UseDynamicPortCreation
             Get
                 Return True
             End Get
@@ -280,13 +280,13 @@ Namespace Model.Shapes.Blocks.IP.NLight
             End Get
         End Property
 
-        Public ReadOnly Property IndexProperty As LimitedResourceProperty
+        Public ReadOnly Property IndexProperty As LimitedResourceProperty Implements ILimitedResource.IndexProperty
             Get
                 Return Properties("Index")
             End Get
         End Property
 
-        Public Property Index As Integer
+        Public Property Index As Integer Implements ILimitedResource.Index
             Get
                 Return CInt(IndexProperty.Value)
             End Get
@@ -310,7 +310,7 @@ Namespace Model.Shapes.Blocks.IP.NLight
             End Set
         End Property
 
-        Public ReadOnly Property UseDynamicPortCreation As Boolean
+        Public ReadOnly Property UseDynamicPortCreation As Boolean Implements IDynamicIOBlock.UseDynamicPortCreation
             Get
                 Return True
             End Get

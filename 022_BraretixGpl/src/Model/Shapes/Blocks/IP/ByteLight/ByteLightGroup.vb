@@ -39,7 +39,7 @@ Namespace Model.Shapes.Blocks.IP.ByteLight
             End Get
         End Property
 
-        Public ReadOnly Property IndexProperty() As LimitedResourceProperty
+        Public ReadOnly Property IndexProperty() As LimitedResourceProperty Implements ILimitedResource.IndexProperty
             Get
                 Return Properties("Index")
             End Get
@@ -55,7 +55,7 @@ Namespace Model.Shapes.Blocks.IP.ByteLight
             End Get
         End Property
 
-        Public Property Index() As Integer
+        Public Property Index() As Integer Implements ILimitedResource.Index
             Get
                 Return IndexProperty.Value
             End Get
@@ -64,7 +64,7 @@ Namespace Model.Shapes.Blocks.IP.ByteLight
             End Set
         End Property
 
-        Public Overridable ReadOnly Property ResourceType() As Type Implements ISelfResourceManageable.ResourceType
+        Public Overridable ReadOnly Property ResourceType() As Type Implements ILimitedResource.ResourceType
             Get
                 Return GetType(Configuration.IP.ByteLight.ByteLightGroupResource)
             End Get
@@ -84,7 +84,7 @@ Namespace Model.Shapes.Blocks.IP.ByteLight
         ''' <summary>
         ''' False, so the port set is fixed to what CreatePorts adds.
         ''' </summary>
-        Public ReadOnly Property UseDynamicPortCreation() As Boolean Implements ISelfResourceManageable.UseDynamicPortCreation
+        Public ReadOnly Property UseDynamicPortCreation() As Boolean Implements IDynamicIOBlock.UseDynamicPortCreation
             Get
                 Return False
             End Get
@@ -289,7 +289,7 @@ Namespace Model.Shapes.Blocks.IP.ByteLight
             ' cast and is ignored.
             Dim lightingGroupResource As ByteLightGroupResource = DirectCast(resource, ByteLightGroupResource)
             If (lightingGroupResource IsNot Nothing) Then
-                Me.TriggerTrendLogInput.SetProgramOnly(Not lightingGroupResource.GenerateTrendLog.Value)
+                Me.TriggerTrendLogInput.SetProgramOnly(Not lightingGroupResource.GenerateTrendLogProperty.Value)
             End If
         End Sub
     End Class

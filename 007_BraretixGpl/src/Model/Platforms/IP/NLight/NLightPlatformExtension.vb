@@ -1,0 +1,31 @@
+Imports Braretix.Gpl.Model.Compilation.IP.NLight
+Imports Braretix.Gpl.Model.Configuration.IP.NLight
+
+Namespace Model.Platforms.IP.NLight
+
+    ''' <summary>
+    ''' Adds nLight to the IP platform: its toolbox, the compilation of its blocks and its resource
+    ''' types (devices, profiles, channels and the BACnet objects their features map to).
+    ''' </summary>
+    Public Class NLightPlatformExtension
+        Inherits IPPlatformExtension
+
+        Public Sub New(ByVal platform As IPPlatform)
+            MyBase.New(platform)
+            DefaultToolboxExtensions.Add(New NLightToolbox())
+            Dim compilation = New NLightCompilation()
+            compilation.RegisterMethods(Me)
+            SupportedResourceTypes.Add(GetType(NLightDeviceResource))
+            SupportedResourceTypes.Add(GetType(NLightProfileResource))
+            SupportedResourceTypes.Add(GetType(NLightChannelResource))
+            For Each feature As NLightFeature In [Enum].GetValues(GetType(NLightFeature))
+                Dim resourceType = NLightFeatureHelper.GetFeatureResourceType(feature)
+                If resourceType IsNot Nothing AndAlso Not SupportedResourceTypes.Contains(resourceType) Then
+                    SupportedResourceTypes.Add(resourceType)
+                End If
+            Next
+        End Sub
+
+    End Class
+
+End Namespace
