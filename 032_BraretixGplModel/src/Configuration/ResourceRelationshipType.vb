@@ -12,5 +12,10 @@ Public Enum ResourceRelationshipType
     ''' <summary> No relationship: any relation of this type is allowed. </summary>
     None = -1
     AssociationRelation = Association
+    ''' <summary>
+    ''' Relations the nLight resources give their BACnet objects. No file settles the values: the next ones.
+    ''' </summary>
+    Network = 3
+    Configuration = 4
 End Enum
 End Namespace

@@ -43,7 +43,7 @@ Namespace Model.Configuration.IP.NLight
 
         Public Overrides ReadOnly Property ObjectType() As Braretix.Network.Data.Bacnet.ObjectType
             Get
-                Return Network.Data.Bacnet.ObjectType.BinaryInput
+                Return Braretix.Network.Data.Bacnet.ObjectType.BinaryInput
             End Get
         End Property
 
@@ -94,7 +94,7 @@ Namespace Model.Configuration.IP.NLight
 
         Public Overrides ReadOnly Property ObjectType() As Braretix.Network.Data.Bacnet.ObjectType
             Get
-                Return Network.Data.Bacnet.ObjectType.AnalogValue
+                Return Braretix.Network.Data.Bacnet.ObjectType.AnalogValue
             End Get
         End Property
 
@@ -141,7 +141,7 @@ Namespace Model.Configuration.IP.NLight
 
         Public Overrides ReadOnly Property ObjectType() As Braretix.Network.Data.Bacnet.ObjectType
             Get
-                Return Network.Data.Bacnet.ObjectType.BinaryValue
+                Return Braretix.Network.Data.Bacnet.ObjectType.BinaryValue
             End Get
         End Property
 
@@ -188,7 +188,7 @@ Namespace Model.Configuration.IP.NLight
 
         Public Overrides ReadOnly Property ObjectType() As Braretix.Network.Data.Bacnet.ObjectType
             Get
-                Return Network.Data.Bacnet.ObjectType.BinaryValue
+                Return Braretix.Network.Data.Bacnet.ObjectType.BinaryValue
             End Get
         End Property
 

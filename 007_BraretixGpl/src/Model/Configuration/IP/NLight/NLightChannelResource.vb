@@ -899,7 +899,7 @@ Namespace Model.Configuration.IP.NLight
         Public Overrides Sub ValidateConfiguration(ByVal platform As Platform)
             MyBase.ValidateConfiguration(platform)
             If IsChannelAlreadyInUse() Then
-                Throw New InvalidConfigurationException("More than one nLight channel are configured identically.", Nothing, ErrorSeverity.Major)
+                Throw New InvalidConfigurationException("More than one nLight channel are configured identically.", Nothing, ErrorSeverity.[Error])
             End If
         End Sub
 

@@ -39,7 +39,7 @@ Namespace Model.Configuration.IP.NLight
 
         Public Overrides ReadOnly Property ObjectType() As Braretix.Network.Data.Bacnet.ObjectType
             Get
-                Return Network.Data.Bacnet.ObjectType.MultiStateInput
+                Return Braretix.Network.Data.Bacnet.ObjectType.MultiStateInput
             End Get
         End Property
 

@@ -70,6 +70,16 @@ Namespace Model.Configuration.IP.NLight
         End Property
 
         <Category("nLight Properties")>
+        <DisplayName("Label")>
+        <Reportable(True)>
+        <[Shared].Properties.XmlElementName("Label")>
+        Public ReadOnly Property Label As GenericProperty(Of String)
+            Get
+                Return Properties.Item("Label")
+            End Get
+        End Property
+
+        <Category("nLight Properties")>
         <DisplayName("Unique identifier")>
         <ReadOnlyProperty(True)>
         <Operational(False)>
@@ -95,6 +105,7 @@ Namespace Model.Configuration.IP.NLight
             Properties.Add(New GenericProperty(Of NLightResourceConfigurationMode)(Me, "Mode"))
             Properties.Add(New GenericProperty(Of NLightConfigurationInSyncStatus)(Me, "InSyncStatus"))
             Properties.Add(New GenericProperty(Of String)(Me, "Model"))
+            Properties.Add(New GenericProperty(Of String)(Me, "Label"))
             Properties.Add(New GenericProperty(Of String)(Me, "UniqueIdentifier"))
 
             ObjectName.PropertyResetValue = String.Empty
@@ -103,8 +114,8 @@ Namespace Model.Configuration.IP.NLight
 
         ''' <summary>Get the generated resource name</summary>
         Public Function GetGeneratedResourceName() As String
-            If Not String.IsNullOrEmpty(Model.Value) Then
-                Return Model.Value
+            If Not String.IsNullOrEmpty(Label.Value) Then
+                Return Label.Value
             End If
 
             Return GetDefaultNameToDisplay()

@@ -6,5 +6,6 @@ Namespace Model.Configuration.IP.NLight
         Manual = 0
         Auto
         Simplified
+        Full
     End Enum
 End Namespace

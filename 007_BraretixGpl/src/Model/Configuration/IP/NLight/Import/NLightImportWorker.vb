@@ -70,7 +70,7 @@ Namespace Model.Configuration.IP.NLight.Import
 				m_CancellationToken = m_CancellationTokenSource.Token
 				' Because the token is passed here, a cancel made before the task starts leaves it
 				' Canceled, and ExecuteRequest never runs.
-				m_Task = Task.Run(Function() ExecuteRequest(request), m_CancellationToken)
+				m_Task = Threading.Tasks.Task.Run(Function() ExecuteRequest(request), m_CancellationToken)
 				' Runs after any outcome, including a fault or a cancel. It clears the fields so
 				' that ImportAsync accepts a new request, then sets the state to Idle.
 				m_Task.ContinueWith(
