@@ -106,6 +106,12 @@ Public Class DrawingDocument
         End Get
     End Property
 
+    <Browsable(False)> Public ReadOnly Property UsesSkeleton As Boolean Implements IDrawingDocument.UsesSkeleton
+        Get
+            Return False
+        End Get
+    End Property
+
     Private ReadOnly Property CustomProperties As CustomPropertyList Implements IDrawingDocument.CustomProperties
         Get
             If m_CustomProperties Is Nothing Then

@@ -89,6 +89,12 @@ Public Interface IDrawingDocument
    ''' ----------------------------------------------------------------------
    ReadOnly Property TagManager() As TagManager
 
+   ''' <summary>
+   ''' True when the document draws its blocks on a skeleton (the EnOcean device block hides its
+   ''' program-only ports then). No document of this code base uses one.
+   ''' </summary>
+   ReadOnly Property UsesSkeleton() As Boolean
+
    ''' ----------------------------------------------------------------------
    ''' <summary>
    ''' ShapeAdded Event

@@ -64,6 +64,12 @@ Public Class TemporaryDrawingDocument
         End Get
     End Property
 
+    Public ReadOnly Property UsesSkeleton As Boolean Implements IDrawingDocument.UsesSkeleton
+        Get
+            Return False
+        End Get
+    End Property
+
 #Region " IDrawingDocument Implementation "
 
     Private ReadOnly Property IDrawingDocument_CustomProperties As CustomPropertyList Implements IDrawingDocument.CustomProperties

@@ -198,6 +198,13 @@ Namespace Shapes.Blocks
         End Property
 
         <Browsable(False)>
+        Public ReadOnly Property UsesSkeleton As Boolean Implements IDrawingDocument.UsesSkeleton
+            Get
+                Return False
+            End Get
+        End Property
+
+        <Browsable(False)>
         Private ReadOnly Property IDocument_Project As Project Implements IDocument.Project
             Get
                 Return Me.Project
