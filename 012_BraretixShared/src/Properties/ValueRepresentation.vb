@@ -67,6 +67,11 @@ Namespace Properties
     DisplayName
     Unspecified
     ''' <summary>
+    ''' Forms the SmartSense model's resources ask for; the writers treat them as the default form.
+    ''' </summary>
+    Index
+    Element
+    ''' <summary>
     ''' Forms the platform plug-ins' points ask for; the writers treat them as the default form.
     ''' </summary>
     DefaultRawValue

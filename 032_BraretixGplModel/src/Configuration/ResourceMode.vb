@@ -220,23 +220,33 @@ Public Enum ResourceMode
     AddWithOptions                  = 56 * 2 ^ 11
 
     ''' <summary>
-    ''' Modes the platform plug-ins (EnOcean, NLight, ByteLight) name. No file settles their values:
-    ''' each takes the next number of the same field; when the field is full, the sign bit, which no
-    ''' other mode uses, is set beside it.
+    ''' Modes the SmartSense resources name. No file settles their values: they take the next
+    ''' multiples of 2 ^ 11.
     ''' </summary>
-    BACnetIP1                       = 57 * 2 ^ 11
-    BACnetMSTP1                     = 58 * 2 ^ 11
-    Discrete                        = 59 * 2 ^ 11
-    Executable                      = 60 * 2 ^ 11
-    Exportable                      = 61 * 2 ^ 11
-    Sensor                          = 62 * 2 ^ 11
-    MultiChannel                    = 63 * 2 ^ 11
-    Named                           = -2 ^ 31 + 1 * 2 ^ 11
-    Network                         = -2 ^ 31 + 2 * 2 ^ 11
-    Monitor                         = -2 ^ 31 + 3 * 2 ^ 11
-    Unique                          = -2 ^ 31 + 4 * 2 ^ 11
-    Use                             = -2 ^ 31 + 5 * 2 ^ 11
-    Managed                         = -2 ^ 31 + 6 * 2 ^ 11
+    SolidState                      = 57 * 2 ^ 11
+    OnlyOne                         = 58 * 2 ^ 11
+    ShownInBOM                      = 59 * 2 ^ 11
+    BacnetMstp                      = 60 * 2 ^ 11
+    Modbus                          = 61 * 2 ^ 11
+
+    ''' <summary>
+    ''' Modes the platform plug-ins (EnOcean, NLight, ByteLight) name. No file settles their values:
+    ''' Discrete and Sensor, which are added together, take the last numbers of the field; the others
+    ''' set the sign bit, which no other mode uses, beside a number of the field.
+    ''' </summary>
+    Discrete                        = 62 * 2 ^ 11
+    Sensor                          = 63 * 2 ^ 11
+    BACnetIP1                       = -2 ^ 31 + 1 * 2 ^ 11
+    BACnetMSTP1                     = -2 ^ 31 + 2 * 2 ^ 11
+    Executable                      = -2 ^ 31 + 3 * 2 ^ 11
+    Exportable                      = -2 ^ 31 + 4 * 2 ^ 11
+    MultiChannel                    = -2 ^ 31 + 5 * 2 ^ 11
+    Named                           = -2 ^ 31 + 6 * 2 ^ 11
+    Network                         = -2 ^ 31 + 7 * 2 ^ 11
+    Monitor                         = -2 ^ 31 + 8 * 2 ^ 11
+    Unique                          = -2 ^ 31 + 9 * 2 ^ 11
+    Use                             = -2 ^ 31 + 10 * 2 ^ 11
+    Managed                         = -2 ^ 31 + 11 * 2 ^ 11
 
 End Enum
 End Namespace

@@ -12,6 +12,10 @@ Public Enum ResourceRelationshipType
     ''' <summary> No relationship: any relation of this type is allowed. </summary>
     None = -1
     AssociationRelation = Association
+    ''' <summary> The names the SmartSense resources use. </summary>
+    Normal = Association
+    Uses = Association
+    Strong = SingleOwnership
     ''' <summary>
     ''' Relations the nLight resources give their BACnet objects. No file settles the values: the next ones.
     ''' </summary>

@@ -26,9 +26,9 @@ Public Class SmartSenseGroupDefinitionManager
 #End Region
 
 #Region " Serialized Fields "
-    <XmlElementName("SmartSenseCommonResource")> _
+    <Braretix.Shared.Serialization.XmlElementName("SmartSenseCommonResource")> _
     Private m_CommonResource As SmartSenseCommonResource
-    <XmlElementName("SmartSenseGroupDefinitions")> _
+    <Braretix.Shared.Serialization.XmlElementName("SmartSenseGroupDefinitions")> _
     Private m_GroupDefinitions As ObjectPropertyContainerCollection(Of SmartSenseGroupDefinition)
 #End Region
 
@@ -276,11 +276,11 @@ Public Class SmartSenseGroupDefinitionManager
 
     Public Function GetGroupDefinition(Of T As SmartSenseGroupDefinition)(ByVal name As String) As T
         ' Names are compared ignoring case with invariant culture. Subtypes of T match too.
-        Return GetGroupDefinitions(Of T)().FirstOrDefault(Function(g As T) String.Equals(g.Name, name, StringComparison.InvariantCultureIgnoreCase))
+        Return GetGroupDefinitions(Of T)().FirstOrDefault(Function(g As T) String.Equals(g.Name.Value, name, StringComparison.InvariantCultureIgnoreCase))
     End Function
 
     Public Function GetGroupDefinition(ByVal type As Type, ByVal name As String) As SmartSenseGroupDefinition
-        Return GetGroupDefinitions(type).FirstOrDefault(Function(g As SmartSenseGroupDefinition) String.Equals(g.Name, name, StringComparison.InvariantCultureIgnoreCase))
+        Return GetGroupDefinitions(type).FirstOrDefault(Function(g As SmartSenseGroupDefinition) String.Equals(g.Name.Value, name, StringComparison.InvariantCultureIgnoreCase))
     End Function
 
     Public Function GetGroupDefinition(Of T As SmartSenseGroupDefinition)(ByVal index As Integer) As T

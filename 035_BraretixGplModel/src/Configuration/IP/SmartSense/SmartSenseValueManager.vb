@@ -87,14 +87,14 @@ Namespace Configuration.IP.SmartSense
 
 #Region " Attributes "
 
-        <XmlElementName("SmartSenseCommonResource")> Private m_CommonResource As SmartSenseCommonResource
+        <Braretix.Shared.Serialization.XmlElementName("SmartSenseCommonResource")> Private m_CommonResource As SmartSenseCommonResource
         <NonSerialized> Private m_DataSourceResourceTypeManager As New SmartSenseDataSourceResourceTypeManager
         ''' <summary>
         ''' The allocation cursor is persisted, so allocation resumes after a reload where it left
         ''' off.
         ''' </summary>
-        <XmlElementName("NextValueIndex")> Private m_NextValueIndex As Integer
-        <XmlElementName("SmartSenseValues")> Private m_Values As ObjectPropertyContainerCollection(Of SmartSenseValue)
+        <Braretix.Shared.Serialization.XmlElementName("NextValueIndex")> Private m_NextValueIndex As Integer
+        <Braretix.Shared.Serialization.XmlElementName("SmartSenseValues")> Private m_Values As ObjectPropertyContainerCollection(Of SmartSenseValue)
         ''' <summary>
         ''' Guards only GetNextAvailableValueIndex.
         ''' </summary>
@@ -1106,7 +1106,7 @@ Namespace Configuration.IP.SmartSense
         ''' <param name="newSystem">The new system to use.</param>
         ''' <remarks></remarks>
         Private Sub ChangeInternalElevationValue(newSystem As MeasurementSystem)
-            Dim elevationValue As SmartSenseNumericValue = TryCast(Me.GetValue(SmartSenseInternalValues.InternalElevation), SmartSenseNumericValue)
+            Dim elevationValue As SmartSenseNumericValue = TryCast(Me.GetValue(SmartSenseInternalValues.Elevation), SmartSenseNumericValue)
             If elevationValue IsNot Nothing Then
                 ' Any system other than US gets the metric template.
                 Dim valueTemplate As SmartSenseValueTemplate = SmartSenseValueTemplateManager.GetValueTemplate("InternalElevationMetricValueTemplate")
@@ -1123,7 +1123,7 @@ Namespace Configuration.IP.SmartSense
         ''' <param name="newSystem">The new system to use.</param>
         ''' <remarks></remarks>
         Private Sub ChangeInternalSpaceTempValue(newSystem As MeasurementSystem)
-            Dim spaceTempSetpointValue As SmartSenseNumericValue = TryCast(Me.GetValue(SmartSenseInternalValues.InternalSpace), SmartSenseNumericValue)
+            Dim spaceTempSetpointValue As SmartSenseNumericValue = TryCast(Me.GetValue(SmartSenseInternalValues.Temperature), SmartSenseNumericValue)
             If spaceTempSetpointValue IsNot Nothing Then
                 ' Any system other than US gets the metric template.
                 Dim valueTemplate As SmartSenseValueTemplate = SmartSenseValueTemplateManager.GetValueTemplate("InternalTemperatureMetricValueTemplate")
