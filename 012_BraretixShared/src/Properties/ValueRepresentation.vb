@@ -71,6 +71,12 @@ Namespace Properties
     ''' </summary>
     Index
     Element
+    ''' <summary>
+    ''' Forms the platform plug-ins' points ask for; the writers treat them as the default form.
+    ''' </summary>
+    DefaultRawValue
+    Description
+    Direct
   End Enum
 End Namespace
 #End Region

@@ -16,5 +16,10 @@ Public Enum ResourceRelationshipType
     Normal = Association
     Uses = Association
     Strong = SingleOwnership
+    ''' <summary>
+    ''' Relations the nLight resources give their BACnet objects. No file settles the values: the next ones.
+    ''' </summary>
+    Network = 3
+    Configuration = 4
 End Enum
 End Namespace

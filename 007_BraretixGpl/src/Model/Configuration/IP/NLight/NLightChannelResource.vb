@@ -126,7 +126,7 @@ Namespace Model.Configuration.IP.NLight
 
         <Category("Selection")>
         <DisplayName("Device ID")>
-        <XmlElementName("HexID")>
+        <[Shared].Properties.XmlElementName("HexID")>
         <DefaultValue("00000000")>
         <MaxLength(8)>
         <CustomValidator("OnValidateGatewayId")>
@@ -151,7 +151,7 @@ Namespace Model.Configuration.IP.NLight
 
         <Category("Selection")>
         <DisplayName("Zone (port)")>
-        <XmlElementName("ZoneID")>
+        <[Shared].Properties.XmlElementName("ZoneID")>
         <DefaultValue(1)>
         Public ReadOnly Property ZoneId As GenericProperty(Of Integer)
             Get
@@ -899,7 +899,7 @@ Namespace Model.Configuration.IP.NLight
         Public Overrides Sub ValidateConfiguration(ByVal platform As Platform)
             MyBase.ValidateConfiguration(platform)
             If IsChannelAlreadyInUse() Then
-                Throw New InvalidConfigurationException("More than one nLight channel are configured identically.", Nothing, ErrorSeverity.Major)
+                Throw New InvalidConfigurationException("More than one nLight channel are configured identically.", Nothing, ErrorSeverity.[Error])
             End If
         End Sub
 

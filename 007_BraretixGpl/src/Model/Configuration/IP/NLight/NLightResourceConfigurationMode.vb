@@ -5,5 +5,7 @@ Namespace Model.Configuration.IP.NLight
     Public Enum NLightResourceConfigurationMode
         Manual = 0
         Auto
+        Simplified
+        Full
     End Enum
 End Namespace
