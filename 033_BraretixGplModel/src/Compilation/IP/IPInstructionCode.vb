@@ -145,5 +145,13 @@ Namespace Compilation.IP
         <InstructionTextAttribute("LOADCFG"), InstructionStackModifierAttribute(0, 0, 255, True)> LoadDynamicConfig = 78
 
         <InstructionTextAttribute("WEATHER"), InstructionStackModifierAttribute(0)> Weather = 79 ' 1 param - 1 result
+
+        ''' <summary>
+        ''' Read and write a SmartSense module parameter, addressed by the identifier on the stack and
+        ''' the parameter number in the instruction. No file settles their codes: they take the next
+        ''' free ones.
+        ''' </summary>
+        <InstructionTextAttribute("RDPARAM"), InstructionStackModifierAttribute(0)> ReadParameter = 83 ' 1 param - 1 result
+        <InstructionTextAttribute("WRPARAM"), InstructionStackModifierAttribute(-2)> WriteParameter = 84 ' 2 params - no result
     End Enum
 End Namespace

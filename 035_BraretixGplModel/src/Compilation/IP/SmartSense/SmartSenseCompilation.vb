@@ -100,9 +100,9 @@ Public Class SmartSenseCompilation
                     ' single bit as 0 or 1. Here it is bit 3: flags 10 (binary 1010) shifted by 3
                     ' give 1, and 1 And 1 is 1.
                     compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & 3 & " to specify the number of bits to shift.", New IPDataParameter(3)))
-                    compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.ShiftRight, "Shift the flags to read the OutOfService"))
+                    compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.BitShiftRight, "Shift the flags to read the OutOfService"))
                     compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push 1 to mask the bit.", New IPDataParameter(1)))
-                    compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.BitAND, "Mask the bit."))
+                    compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.BitwiseAnd, "Mask the bit."))
 
                     Return
 
@@ -111,9 +111,9 @@ Public Class SmartSenseCompilation
                     compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.ReadParameter, "Read the StatusFlags of the SmartSense Input", New LiteralParameter(261, 2)))
                     ' This case reads bit 1 of the status flags.
                     compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & 1 & " to specify the number of bits to shift.", New IPDataParameter(1)))
-                    compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.ShiftRight, "Shift the flags to read the Fault"))
+                    compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.BitShiftRight, "Shift the flags to read the Fault"))
                     compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push 1 to mask the bit.", New IPDataParameter(1)))
-                    compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.BitAND, "Mask the bit."))
+                    compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.BitwiseAnd, "Mask the bit."))
                     Return
 
                 Case oSmartSenseModule.IsInAlarmOutputPort(port) AndAlso oSmartSenseObjectResource IsNot Nothing
@@ -122,9 +122,9 @@ Public Class SmartSenseCompilation
                     ' A shift of 0 leaves the flags as read, so the mask picks bit 0 with the same
                     ' instruction sequence as the other status cases.
                     compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & 0 & " to specify the number of bits to shift.", New IPDataParameter(0)))
-                    compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.ShiftRight, "Shift the flags to read the InAlarm"))
+                    compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.BitShiftRight, "Shift the flags to read the InAlarm"))
                     compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push 1 to mask the bit.", New IPDataParameter(1)))
-                    compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.BitAND, "Mask the bit."))
+                    compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.BitwiseAnd, "Mask the bit."))
                     Return
 
                 Case oSmartSenseModule.IsValueOutputPort(port) AndAlso oSmartSenseValue IsNot Nothing

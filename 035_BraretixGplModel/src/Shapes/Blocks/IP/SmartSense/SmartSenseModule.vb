@@ -897,7 +897,7 @@ Namespace Shapes.Blocks.IP.SmartSense
             Dim portsCreationInfo = New SmartSenseModuleDymanicPortsCreationInfo()
 
             'Delegate container creation to platform that will contribute
-            Dim platformExtension = resource.Project.DevicePlatform.GetPlatformExtensions().OfType(Of SmartSensePlatformExtension)().FirstOrDefault()
+            Dim platformExtension = System.Linq.Enumerable.FirstOrDefault(resource.Project.DevicePlatform.GetPlatformExtensions().OfType(Of SmartSensePlatformExtension)())
             System.Diagnostics.Debug.Assert(platformExtension IsNot Nothing, "Module should belong to a platform that contains a SmartSense platform extension.")
 
             If platformExtension IsNot Nothing Then
