@@ -214,14 +214,20 @@ Public Enum ResourceMode
     WithNetworkInputs               = 55 * 2 ^ 11
 
     ''' <summary>
+    ''' The user may add resources of the type (Add and Add With Options in the resource tree). No
+    ''' file settles the value: it takes the next multiple of 2 ^ 11.
+    ''' </summary>
+    AddWithOptions                  = 56 * 2 ^ 11
+
+    ''' <summary>
     ''' Modes the SmartSense resources name. No file settles their values: they take the next
     ''' multiples of 2 ^ 11.
     ''' </summary>
-    SolidState                      = 56 * 2 ^ 11
-    OnlyOne                         = 57 * 2 ^ 11
-    ShownInBOM                      = 58 * 2 ^ 11
-    BacnetMstp                      = 59 * 2 ^ 11
-    Modbus                          = 60 * 2 ^ 11
+    SolidState                      = 57 * 2 ^ 11
+    OnlyOne                         = 58 * 2 ^ 11
+    ShownInBOM                      = 59 * 2 ^ 11
+    BacnetMstp                      = 60 * 2 ^ 11
+    Modbus                          = 61 * 2 ^ 11
 
 End Enum
 End Namespace
