@@ -319,7 +319,7 @@ Namespace Configuration.IP.SmartSense
                                                                                        End Function))
             ' The target index is read before the move. It depends on Alarm's position after all
             ' the Adds above, so changing the add order moves Tags in the property list.
-            Me.Properties.MoveItemToIndex(Me.TagsProperty, Me.Properties.IndexOf(Me.AlarmProperty) - 1)
+            Me.Properties.MoveItemToIndex(Me.Tags, Me.Properties.IndexOf(Me.AlarmProperty) - 1)
             ' Only the default alarm is attached here. Later swaps are attached in
             ' OnResourcePropertyChanged.
             DirectCast(Me.AlarmProperty.Value, IPResourceOwnedComponent).SetResource(Me)
