@@ -71,6 +71,7 @@ Namespace Properties
     ''' </summary>
     Index
     Element
+    Cov
   End Enum
 End Namespace
 #End Region
