@@ -83,6 +83,7 @@ Namespace Properties
     NotWritten
     NotLicensedInDemoOrSS1Version
     Read
+    Application
   End Enum
 #End Region
 

@@ -72,6 +72,8 @@ Namespace Properties
     Index
     Element
     Cov
+    Number
+    ValueMember
   End Enum
 End Namespace
 #End Region

@@ -28,6 +28,10 @@ Public Enum XmlRepresentation
   XmlAttributeMember = AsAttribute
   XmlAttribute = AsAttribute
   ElementValue = AsElement
+  AsNodeElement = AsElement
+  Node = AsElement
+  FullXml = AsElement
+  Always = AsElement
 End Enum
 #End Region
 

@@ -16,6 +16,8 @@ Namespace Configuration.IP.SmartSense.Compilation
         ''' The SmartSenseModuleCompilationOutput.
         ''' </summary>
         ReadOnly Property ModuleOutput() As SmartSenseModuleCompilationOutput
+
+        ReadOnly Property Config() As SmartSenseConfigurationResource
 #End Region
 
 

@@ -17,6 +17,8 @@ Namespace Configuration.IP.SmartSense.Compilation
         ''' </summary>
         ReadOnly Property ModuleOutput() As SmartSenseModuleCompilationOutput
 
+        ReadOnly Property Config() As SmartSenseConfigurationResource
+
 #End Region
 
 

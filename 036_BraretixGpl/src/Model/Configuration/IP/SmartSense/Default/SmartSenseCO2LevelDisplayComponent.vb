@@ -22,7 +22,7 @@ Namespace Model.Configuration.IP.SmartSense.Default
 
         <Category("Display value")>
         <MergeInParent(True)>
-        <XmlElementName("")>
+        <Braretix.Shared.Properties.XmlElementName("")>
         Public ReadOnly Property DisplayValue() As GenericProperty(Of SmartSenseEntityValueHolder)
             Get
                 Return Me.Properties("DisplayValue")
@@ -34,7 +34,7 @@ Namespace Model.Configuration.IP.SmartSense.Default
         ''' </summary>
         <Category("Format")>
         <DisplayName("Unit mode")>
-        <DefaultValue(SmartSenseUnitMode.Default)>
+        <DefaultValue(SmartSenseUnitMode.DefaultUnit)>
         <Operational(False, PropertyOperationState.Application)>
         Public ReadOnly Property UnitMode() As GenericProperty(Of SmartSenseUnitMode)
             Get
@@ -44,7 +44,7 @@ Namespace Model.Configuration.IP.SmartSense.Default
 
         <Category("Format")>
         <MergeInParent(True)>
-        <XmlElementName("")>
+        <Braretix.Shared.Properties.XmlElementName("")>
         Public ReadOnly Property Units() As GenericProperty(Of SmartSenseUnit)
             Get
                 ' Defaults to a single unit in parts per million.

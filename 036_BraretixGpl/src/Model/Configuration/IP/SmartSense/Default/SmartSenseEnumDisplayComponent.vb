@@ -24,7 +24,7 @@ Namespace Model.Configuration.IP.SmartSense.Default
         <Category("Enumeration")>
         <DisplayName("Value")>
         <MergeInParent(True)>
-        <XmlElementName("")>
+        <Braretix.Shared.Properties.XmlElementName("")>
         Public ReadOnly Property EnumerationValue() As GenericProperty(Of SmartSenseEntityValueHolder)
             Get
                 Return Properties("EnumerationValue")

@@ -21,7 +21,7 @@ Namespace Model.Configuration.IP.SmartSense.Default
 
         <Category("Display value")>
         <MergeInParent(True)>
-        <XmlElementName("")>
+        <Braretix.Shared.Properties.XmlElementName("")>
         Public ReadOnly Property DisplayValue() As GenericProperty(Of SmartSenseEntityValueHolder)
             Get
                 Return Me.Properties("DisplayValue")
@@ -46,7 +46,7 @@ Namespace Model.Configuration.IP.SmartSense.Default
 
         <Category("Format")>
         <DisplayName("Unit mode")>
-        <DefaultValue(SmartSenseUnitMode.Default)>
+        <DefaultValue(SmartSenseUnitMode.DefaultUnit)>
         <Operational(False, PropertyOperationState.Application)>
         Public ReadOnly Property UnitMode() As GenericProperty(Of SmartSenseUnitMode)
             Get
@@ -57,7 +57,7 @@ Namespace Model.Configuration.IP.SmartSense.Default
 
         <Category("Format")>
         <MergeInParent(True)>
-        <XmlElementName("")>
+        <Braretix.Shared.Properties.XmlElementName("")>
         Public ReadOnly Property Units() As GenericProperty(Of SmartSenseUnit)
             Get
                 ' Defaults to a single unit in percent.

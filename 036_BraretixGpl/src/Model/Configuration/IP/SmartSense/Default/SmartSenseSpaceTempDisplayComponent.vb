@@ -35,7 +35,7 @@ Namespace Model.Configuration.IP.SmartSense.Default
 
 		<Category("Display value")>
 		<MergeInParent(True)>
-		<XmlElementName("")>
+		<Braretix.Shared.Properties.XmlElementName("")>
 		Public ReadOnly Property DisplayValue() As GenericProperty(Of SmartSenseEntityValueHolder)
 			Get
 				Return DirectCast(Properties("DisplayValue"), GenericProperty(Of SmartSenseEntityValueHolder))
@@ -67,7 +67,7 @@ Namespace Model.Configuration.IP.SmartSense.Default
 
 		<Category("Format")>
 		<MergeInParent(True)>
-		<XmlElementName("")>
+		<Braretix.Shared.Properties.XmlElementName("")>
 		Public ReadOnly Property Units() As GenericProperty(Of SmartSenseUnit)
 			Get
 				Return DirectCast(Properties("Units"), GenericProperty(Of SmartSenseUnit))

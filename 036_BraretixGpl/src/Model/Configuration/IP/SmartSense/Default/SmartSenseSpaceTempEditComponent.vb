@@ -43,7 +43,7 @@ Namespace Model.Configuration.IP.SmartSense.Default
         <Category("Temperature")>
         <DisplayName("Temperature")>
         <MergeInParent(True)>
-        <XmlElementName("")>
+        <Braretix.Shared.Properties.XmlElementName("")>
         Public ReadOnly Property DisplayValue As GenericProperty(Of SmartSenseEntityValueHolder)
             Get
                 Return DirectCast(Properties("DisplayValue"), GenericProperty(Of SmartSenseEntityValueHolder))
@@ -53,7 +53,7 @@ Namespace Model.Configuration.IP.SmartSense.Default
         <Category("Setpoint")>
         <DisplayName("Setpoint")>
         <MergeInParent(True)>
-        <XmlElementName("")>
+        <Braretix.Shared.Properties.XmlElementName("")>
         Public ReadOnly Property EditValue As GenericProperty(Of SmartSenseEntityValueHolder)
             Get
                 Return DirectCast(Properties("EditValue"), GenericProperty(Of SmartSenseEntityValueHolder))
@@ -72,7 +72,7 @@ Namespace Model.Configuration.IP.SmartSense.Default
         <Category("Heating/Cooling")>
         <DisplayName("Heating/Cooling")>
         <MergeInParent(True)>
-        <XmlElementName("")>
+        <Braretix.Shared.Properties.XmlElementName("")>
         Public ReadOnly Property HeatingCoolingValue As GenericProperty(Of SmartSenseEntityValueHolder)
             Get
                 Return DirectCast(Properties("HeatingCoolingValue"), GenericProperty(Of SmartSenseEntityValueHolder))
@@ -103,7 +103,7 @@ Namespace Model.Configuration.IP.SmartSense.Default
 
         <Category("Setpoint")>
         <MergeInParent(True)>
-        <XmlElementName("")>
+        <Braretix.Shared.Properties.XmlElementName("")>
         Public ReadOnly Property TemperatureUnits As GenericProperty(Of SmartSenseUnit)
             Get
                 Return DirectCast(Properties("TemperatureUnits"), GenericProperty(Of SmartSenseUnit))
@@ -133,7 +133,7 @@ Namespace Model.Configuration.IP.SmartSense.Default
 
         <Category("Limits")>
         <MergeInParent(True)>
-        <XmlElementName("")>
+        <Braretix.Shared.Properties.XmlElementName("")>
         Public ReadOnly Property LimitsProperty As GenericProperty(Of SmartSenseLimits) Implements ISmartSenseLimits.LimitsProperty
             Get
                 ' The backing key is "Limits", not the property name. It must match the name used
@@ -156,7 +156,7 @@ Namespace Model.Configuration.IP.SmartSense.Default
         <Category("Humidity")>
         <DisplayName("Humidity")>
         <MergeInParent(True)>
-        <XmlElementName("")>
+        <Braretix.Shared.Properties.XmlElementName("")>
         Public ReadOnly Property HumidityDisplayValue As GenericProperty(Of SmartSenseEntityValueHolder)
             Get
                 Return DirectCast(Properties("HumidityDisplayValue"), GenericProperty(Of SmartSenseEntityValueHolder))
@@ -188,7 +188,7 @@ Namespace Model.Configuration.IP.SmartSense.Default
 
         <Category("Humidity")>
         <MergeInParent(True)>
-        <XmlElementName("")>
+        <Braretix.Shared.Properties.XmlElementName("")>
         Public ReadOnly Property HumidityUnits As GenericProperty(Of SmartSenseUnit)
             Get
                 Return DirectCast(Properties("HumidityUnits"), GenericProperty(Of SmartSenseUnit))
@@ -208,7 +208,7 @@ Namespace Model.Configuration.IP.SmartSense.Default
         <Category("CO2")>
         <DisplayName("CO2")>
         <MergeInParent(True)>
-        <XmlElementName("")>
+        <Braretix.Shared.Properties.XmlElementName("")>
         Public ReadOnly Property Co2DisplayValue As GenericProperty(Of SmartSenseEntityValueHolder)
             Get
                 Return DirectCast(Properties("Co2DisplayValue"), GenericProperty(Of SmartSenseEntityValueHolder))
@@ -240,7 +240,7 @@ Namespace Model.Configuration.IP.SmartSense.Default
 
         <Category("CO2")>
         <MergeInParent(True)>
-        <XmlElementName("")>
+        <Braretix.Shared.Properties.XmlElementName("")>
         Public ReadOnly Property Co2Units As GenericProperty(Of SmartSenseUnit)
             Get
                 Return DirectCast(Properties("Co2Units"), GenericProperty(Of SmartSenseUnit))
