@@ -1,0 +1,35 @@
+Imports Braretix.Gpl.UI
+Imports Braretix.Gpl.UI.UIPlatforms
+Imports Braretix.Gpl.Model.Platforms
+Imports Braretix.Gpl.Model.Platforms.IP
+
+Namespace Global.Braretix.Gpl.UI.UIPlatforms.IP2.SmartSense
+''' <summary>
+''' Hooks the IP2 SmartSense extensions into the application. Only extension types are registered here,
+''' never instances; their constructors take the platform they extend.
+''' </summary>
+Public Class IP2SmartSenseApplicationExtension
+	Implements IApplicationExtension
+
+	Private WithEvents m_Application As GplApplication
+
+	Public Sub New(ByVal application As GplApplication)
+		m_Application = application
+	End Sub
+
+	Public ReadOnly Property Application() As GplApplication
+		Get
+			Return m_Application
+		End Get
+	End Property
+
+	Private Sub Register() Implements IApplicationExtension.Register
+    Platform.RegisterPlatformExtension(GetType(Global.Braretix.Gpl.Model.Platforms.IP2.IP2Platform), GetType(Global.Braretix.Gpl.Model.Platforms.IP2.SmartSense.IP2SmartSensePlatformExtension))
+	End Sub
+
+	Private Sub Unregister() Implements IApplicationExtension.Unregister
+
+	End Sub
+
+End Class
+End Namespace
