@@ -90,6 +90,7 @@ Namespace Properties
     NotWritten
     NotLicensedInDemoOrSS1Version
     Read
+    Application
   End Enum
 #End Region
 

@@ -77,6 +77,9 @@ Namespace Properties
     DefaultRawValue
     Description
     Direct
+    Cov
+    Number
+    ValueMember
   End Enum
 End Namespace
 #End Region

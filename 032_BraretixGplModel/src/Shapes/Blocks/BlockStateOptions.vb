@@ -28,14 +28,14 @@ Namespace Shapes.Blocks
     ''' <summary>
     ''' Options the M-Bus device block names. No file settles their values: the next free bits.
     ''' </summary>
-    InputsOutputs = 128
-    BarSegments = 256
+    InputsOutputs = 2048
+    BarSegments = 4096
     ''' <summary>
     ''' Options the EnOcean device block names. No file settles their values: the next free bits.
     ''' </summary>
-    AnnotationText = 512
-    Port = 1024
-    Geometry = 2048
-    Text = 4096
+    AnnotationText = 8192
+    Port = 16384
+    Geometry = 32768
+    Text = 65536
   End Enum
 End Namespace
