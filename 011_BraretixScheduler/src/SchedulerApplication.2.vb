@@ -360,7 +360,7 @@ Partial Public Class SchedulerApplication
     End Sub
 
     Private Function IsEditEnumEnabled() As Boolean
-        If ControlType = UI.Enums.ControlType.ScheduleType AndAlso (ScheduleManager.Schedule.TypeCode = ScheduleType.Boolean OrElse ScheduleManager.Schedule.TypeCode = ScheduleType.Enumerated) Then
+        If ControlType = UI.Enums.ControlType.ScheduleType AndAlso ScheduleManager.Schedule IsNot Nothing AndAlso (ScheduleManager.Schedule.TypeCode = ScheduleType.Boolean OrElse ScheduleManager.Schedule.TypeCode = ScheduleType.Enumerated) Then
             Return Not IsAppointmentEditing()
         End If
         Return False
