@@ -25,4 +25,9 @@ Public Enum BooleanEditingStyle As Integer
     ''' </summary>
     ComboBox = 3
 
+    ''' <summary>
+    ''' Boolean data will be edited as a single uncheck choice (value guessed: no file settles it).
+    ''' </summary>
+    Uncheck = 4
+
 End Enum

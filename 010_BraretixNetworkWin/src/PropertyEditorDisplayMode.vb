@@ -27,4 +27,9 @@ Public Enum PropertyEditorDisplayMode As Integer
 
     Label = 2
 
+    ''' <summary>
+    ''' The value is shown as text laid out horizontally (value guessed: no file settles it).
+    ''' </summary>
+    TextualHorizontal = 3
+
 End Enum
