@@ -158,7 +158,7 @@ Public Class SchedulerApplicationRuntimeManager
 	Private Sub InitializeDrfCatalogs()
 		'When stand-alone, the DRF catalogs are used to populate controllers with iAPPs and nciIn values
 		'Force folder as a source for now
-		DrfManager.XmlDrfDirectory = Path.Combine(Application.StartupPath, "Config\Catalog")
+		DrfManager.XmlDrfDirectory = Path.Combine(Path.Combine(Application.StartupPath, "Config"), "Catalog")
 		DrfManager.CatalogSource = Braretix.Network.Data.Lon.Drf.DrfCatalogSourceType.XmlFolders
 
 		'Add the runtime directory that contains the catalog compiled from the installed AX library
@@ -189,7 +189,7 @@ Public Class SchedulerApplicationRuntimeManager
 		Try
 			Dim builderProcess As New Process()
 			builderProcess.StartInfo = New ProcessStartInfo()
-			builderProcess.StartInfo.FileName = "Braretix.Gpl.XmlDrfBuilder.exe"
+			builderProcess.StartInfo.FileName = Path.Combine(Application.StartupPath, "Braretix.Gpl.XmlDrfBuilder.exe")
 			builderProcess.StartInfo.Arguments = BuildXmlDrfBuilderArguments()
 			builderProcess.StartInfo.RedirectStandardOutput = False
 			builderProcess.StartInfo.UseShellExecute = False

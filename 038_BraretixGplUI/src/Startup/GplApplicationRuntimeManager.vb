@@ -270,7 +270,7 @@ Namespace Startup
         ''' up.
         ''' </summary>
         Private Sub InitializeDrfCatalogs()
-            DrfManager.XmlDrfDirectory = Path.Combine(Application.StartupPath, "Config\Catalog")
+            DrfManager.XmlDrfDirectory = Path.Combine(Path.Combine(Application.StartupPath, "Config"), "Catalog")
             'NO LDRF LOADING
             DrfManager.CatalogSource = DrfCatalogSourceType.XmlOnly
 
@@ -297,7 +297,7 @@ Namespace Startup
 
                 Dim builderProcess As New Process
                 builderProcess.StartInfo = New ProcessStartInfo()
-                builderProcess.StartInfo.FileName = "Braretix.Gpl.XmlDrfBuilder.exe"
+                builderProcess.StartInfo.FileName = Path.Combine(Application.StartupPath, "Braretix.Gpl.XmlDrfBuilder.exe")
                 builderProcess.StartInfo.Arguments = BuildXmlDrfBuilderArguments()
                 builderProcess.StartInfo.RedirectStandardOutput = False
 
