@@ -67,6 +67,7 @@ Public Class ScheduleFileTests
         Finally
             ' The platform listens to the server's connection; it stops before the server closes.
             SchedulerApplication.Instance?.PlatForm?.Dispose()
+            SchedulerApplication.Instance?.Dispose()
             server.Dispose()
             standIn.Kill()
         End Try

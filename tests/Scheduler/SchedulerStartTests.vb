@@ -20,6 +20,8 @@ Public Class SchedulerStartTests
             Assert.True(menuBar.Tools.Count >= 4)
             form.Close()
         End Using
+        ' The application outlives its window; the next window test starts a new one.
+        Braretix.Scheduler.SchedulerApplication.Instance?.Dispose()
     End Sub
 
 End Class
