@@ -103,5 +103,10 @@ Namespace Configuration.Common
 		ReadRegister = 29
 		<Description("Clear Motion")>
 		ClearMotion = 30
+		' ShortStack configurator names
+		<Description("Perform Action")>
+		PerformAction = 500
+		<Description("Select Group Enumeration")>
+		SelectGroupEnumeration = 501
 	End Enum
 End Namespace

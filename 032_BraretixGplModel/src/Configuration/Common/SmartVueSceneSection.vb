@@ -7,5 +7,8 @@ Namespace Configuration.Common
 		QuickEdit = 1
 		MenuScenes = 2
 		AdvancedMenuScenes = 3
+		' ShortStack configurator names
+		Alarms = 500
+		Scenes = 501
 	End Enum
 End Namespace

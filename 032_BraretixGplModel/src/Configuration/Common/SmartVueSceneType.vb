@@ -33,5 +33,15 @@ Namespace Configuration.Common
 		AlarmValueClock
 		Schedule
 		LabelTemperature
+		' ShortStack configurator names
+		AdjustBacklight = 500
+		AdvancedCondition = 501
+		AdvancedScene = 502
+		CheckProxyKey = 503
+		ScrollNoSelect = 504
+		Scrollable = 505
+		SmartVueVerifiesProgramPassword = 506
+		UpOneLevel = 507
+		Menu_P = 508
 	End Enum
 End Namespace

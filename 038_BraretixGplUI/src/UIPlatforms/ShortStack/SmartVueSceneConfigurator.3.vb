@@ -106,7 +106,7 @@ Namespace UIPlatforms.ShortStack
                 ' Rename uses the same test as Delete's selection check but skips the
                 ' advancedScene exclusion.
                 Dim IsRenmaedSpecail = Not miltiple AndAlso utwMenu.SelectedNodes(0).Tag IsNot Nothing AndAlso TypeOf utwMenu.SelectedNodes(0).Tag Is ISmartVueEntity AndAlso utwMenu.SelectedNodes(0).Parent.Key <> "Scenes"
-                Dim IsAdvancedSceneNode = TypeOf utwMenu.SelectedNodes(0).Tag Is SmartVueScene AndAlso CType(utwMenu.SelectedNodes(0).Tag, SmartVueScene).Section = SmartVueSceneSection.Advanced
+                Dim IsAdvancedSceneNode = TypeOf utwMenu.SelectedNodes(0).Tag Is SmartVueScene AndAlso CType(utwMenu.SelectedNodes(0).Tag, SmartVueScene).Section = SmartVueSceneSection.AdvancedMenuScenes
 
                 '---- End New tree menu ----'
 

@@ -40,37 +40,37 @@ Namespace UIPlatforms.ShortStack
 
                 ' Menu Scenes
                 Case "NormalDisplay"
-                    Me.AddNewScene(SmartVueSceneType.Normal, SmartVueSceneFunction.Display)
+                    Me.AddNewScene(SmartVueSceneType.NormalScene, SmartVueSceneFunction.NormalDisplay)
                 Case "EditValue"
-                    Me.AddNewScene(SmartVueSceneType.Normal, SmartVueSceneFunction.EditValue)
+                    Me.AddNewScene(SmartVueSceneType.NormalScene, SmartVueSceneFunction.EditWithUpAndDown)
                 Case "DisplayEditValue"
-                    Me.AddNewScene(SmartVueSceneType.Normal, SmartVueSceneFunction.DisplayEditValue)
+                    Me.AddNewScene(SmartVueSceneType.NormalScene, SmartVueSceneFunction.DisplayEditWithUpAndDown)
                 Case "ChangeRegister"
-                    Me.AddNewScene(SmartVueSceneType.Normal, SmartVueSceneFunction.ChangeRegister)
+                    Me.AddNewScene(SmartVueSceneType.NormalScene, SmartVueSceneFunction.ChangeRegister)
                 Case "SelectStringEnumeration"
-                    Me.AddNewScene(SmartVueSceneType.Normal, SmartVueSceneFunction.SelectStringEnumeration)
+                    Me.AddNewScene(SmartVueSceneType.NormalScene, SmartVueSceneFunction.SelectStringEnumeration)
                 Case "SelectValueEnumeration"
-                    Me.AddNewScene(SmartVueSceneType.Normal, SmartVueSceneFunction.SelectValueEnumeration)
+                    Me.AddNewScene(SmartVueSceneType.NormalScene, SmartVueSceneFunction.SelectValueEnumeration)
                 Case "SelectGroupEnumeration"
-                    Me.AddNewScene(SmartVueSceneType.Normal, SmartVueSceneFunction.SelectGroupEnumeration)
+                    Me.AddNewScene(SmartVueSceneType.NormalScene, SmartVueSceneFunction.SelectGroupEnumeration)
                 Case "PasswordValidation"
-                    Me.AddNewScene(SmartVueSceneType.ValidationPassword, SmartVueSceneFunction.ValidateChildScene)
+                    Me.AddNewScene(SmartVueSceneType.PasswordValidation, SmartVueSceneFunction.PasswordValidation)
                 Case "Exit"
-                    Me.AddNewScene(SmartVueSceneType.Exit, SmartVueSceneFunction.Display)
+                    Me.AddNewScene(SmartVueSceneType.ExitScene, SmartVueSceneFunction.NormalDisplay)
 
                     ' Quick Edit Scenes
                 Case "DisplaySpaceTemp"
-                    Me.AddNewScene(SmartVueSceneType.DisplaySpaceTemp, SmartVueSceneFunction.Display)
+                    Me.AddNewScene(SmartVueSceneType.DisplaySpaceTemperature, SmartVueSceneFunction.NormalDisplay)
                 Case "DisplayRelativeHumidity"
-                    Me.AddNewScene(SmartVueSceneType.DisplaySpaceRH, SmartVueSceneFunction.Display)
+                    Me.AddNewScene(SmartVueSceneType.DisplayRelativeHumidity, SmartVueSceneFunction.NormalDisplay)
                 Case "DisplayCO2"
-                    Me.AddNewScene(SmartVueSceneType.DisplaySpaceCO2, SmartVueSceneFunction.Display)
+                    Me.AddNewScene(SmartVueSceneType.DisplayCO2, SmartVueSceneFunction.NormalDisplay)
                 Case "HardwareInfo"
-                    Me.AddNewScene(SmartVueSceneType.HardwareInfo, SmartVueSceneFunction.HardwareInformation)
+                    Me.AddNewScene(SmartVueSceneType.DisplayHardwareInfo, SmartVueSceneFunction.ShowHardwareInfo)
                 Case "CalibrateSpaceTemp"
-                    Me.AddNewScene(SmartVueSceneType.CalibrateSpaceTemp, SmartVueSceneFunction.EditValue)
+                    Me.AddNewScene(SmartVueSceneType.CalibrateSpaceTemp, SmartVueSceneFunction.EditWithUpAndDown)
                 Case "CalibrateHumidity"
-                    Me.AddNewScene(SmartVueSceneType.CalibrateRelativeHumidity, SmartVueSceneFunction.EditValue)
+                    Me.AddNewScene(SmartVueSceneType.CalibrateHumidity, SmartVueSceneFunction.EditWithUpAndDown)
                 Case "CalibrateCO2"
                 Case "WirelessCommissioning"
                     Me.AddNewScene(SmartVueSceneType.WirelessCommissioning, SmartVueSceneFunction.SelectValueEnumeration)
@@ -79,7 +79,7 @@ Namespace UIPlatforms.ShortStack
                 Case "EditSubnetId"
                     Me.AddNewScene(SmartVueSceneType.EditSubnetId, SmartVueSceneFunction.PerformAction)
                 Case "EditDateTime"
-                    Me.AddNewScene(SmartVueSceneType.EditDateTime, SmartVueSceneFunction.DateTimeEdition)
+                    Me.AddNewScene(SmartVueSceneType.EditDateTime, SmartVueSceneFunction.EditDateTime)
                 Case "AdjustContrast"
                     Me.AddNewScene(SmartVueSceneType.AdjustBacklight, SmartVueSceneFunction.PerformAction)
                 Case "AdjustMotionSensitivity"
@@ -87,7 +87,7 @@ Namespace UIPlatforms.ShortStack
 
                     ' Registers
                 Case "AddSubMenu"
-                    Me.AddNewScene(SmartVueSceneType.Menu, SmartVueSceneFunction.Display)
+                    Me.AddNewScene(SmartVueSceneType.SubMenu, SmartVueSceneFunction.NormalDisplay)
                 Case "AddValueRegister"
                     Me.AddNewRegister(GetType(SmartVueValueRegister))
 
@@ -156,12 +156,12 @@ Namespace UIPlatforms.ShortStack
             ' with halves going to the even number, so 2.5 becomes 2.
             newScene.Timeout.Value = CInt(Resource.Config.SceneTimeout.Value)
 
-            If newScene.SceneType = SmartVueSceneType.DisplaySpaceTemp OrElse newScene.SceneType = SmartVueSceneType.CalibrateSpaceTemp Then
+            If newScene.SceneType = SmartVueSceneType.DisplaySpaceTemperature OrElse newScene.SceneType = SmartVueSceneType.CalibrateSpaceTemp Then
 
                 ' IIf evaluates both branches and returns Object, which is then converted to
                 ' SmartVueUnit. A metric project gets Celsius and any other measurement system
                 ' gets Fahrenheit.
-                Dim defaultUnit As SmartVueUnit = IIf(Me.Resource.ResourceManager.Project.MeasurementSystem = MeasurementSystem.Metric, SmartVueUnitIcon.Celsius, SmartVueUnitIcon.Fahrenheit)
+                Dim defaultUnit As SmartVueUnit = IIf(Me.Resource.ResourceManager.Project.MeasurementSystem = MeasurementSystem.Metric, SmartVueUnitIcon.DegreesCelsius, SmartVueUnitIcon.DegreesFahrenheit)
 
                 newScene.UnitIcon.Value = New SmartVueValueHolder(defaultUnit)
 

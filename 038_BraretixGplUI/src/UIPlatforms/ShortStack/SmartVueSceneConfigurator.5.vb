@@ -399,7 +399,7 @@ Partial Public Class SmartVueSceneConfigurator
 
     Private Sub SmartVueSceneValueChanged(ByVal sender As Object, ByVal e As PropertyValueChangedEventArgs)
         Dim currentScene As SmartVueScene = CType(utwMenu.SelectedNodes(0).Tag, SmartVueScene)
-        If currentScene.SceneFunction.Value <> SmartVueSceneFunction.HvacMode Then
+        If currentScene.SceneFunction.Value <> SmartVueSceneFunction.SelectHvacModeIconGroup Then
             ' Picking another enum register resets the filter settings so the old register's
             ' filter does not carry over. This is skipped while controls are being filled.
             If TypeOf e.NewValue Is SmartVueEnumRegister AndAlso Not m_InitializingControls Then
@@ -416,25 +416,25 @@ Partial Public Class SmartVueSceneConfigurator
                 Select Case CType(e.NewValue, SmartVueEnumRegister).IconType
 
                     Case GetType(SmartVueUnitIcon)
-                        currentScene.SceneFunction.Value = SmartVueSceneFunction.HtHoneywell
+                        currentScene.SceneFunction.Value = SmartVueSceneFunction.SelectUnitIconGroup
                     Case GetType(SmartVueFanSpeedIcon)
-                        currentScene.SceneFunction.Value = SmartVueSceneFunction.FanHoneywell
+                        currentScene.SceneFunction.Value = SmartVueSceneFunction.SelectFanSpeedIconGroup
                     Case GetType(SmartVueHvacModeIcon)
-                        currentScene.SceneFunction.Value = SmartVueSceneFunction.HvacModeHoneywell
+                        currentScene.SceneFunction.Value = SmartVueSceneFunction.SelectHvacModeIconGroup
                     Case GetType(SmartVueOccupancyIcon)
-                        currentScene.SceneFunction.Value = SmartVueSceneFunction.Occupancy
+                        currentScene.SceneFunction.Value = SmartVueSceneFunction.SelectOccupancyIconGroup
                     Case GetType(SmartVueEcoVueIcon)
-                        currentScene.SceneFunction.Value = SmartVueSceneFunction.EcoVue
+                        currentScene.SceneFunction.Value = SmartVueSceneFunction.SelectEcoVueIconGroup
                     Case GetType(SmartVueAlarmIcon)
-                        currentScene.SceneFunction.Value = SmartVueSceneFunction.Alarm
+                        currentScene.SceneFunction.Value = SmartVueSceneFunction.SelectAlarmIconGroup
                     Case GetType(SmartVueLightIcon)
-                        currentScene.SceneFunction.Value = SmartVueSceneFunction.Light
+                        currentScene.SceneFunction.Value = SmartVueSceneFunction.SelectLightIconGroup
                     Case GetType(SmartVueBlindIcon)
-                        currentScene.SceneFunction.Value = SmartVueSceneFunction.Blinds
+                        currentScene.SceneFunction.Value = SmartVueSceneFunction.SelectBlindIconGroup
                     Case GetType(SmartVueTemperatureIcon)
-                        currentScene.SceneFunction.Value = SmartVueSceneFunction.Temperature
+                        currentScene.SceneFunction.Value = SmartVueSceneFunction.SelectTemperatureIconGroup
                     Case GetType(SmartVueClockIcon)
-                        currentScene.SceneFunction.Value = SmartVueSceneFunction.Clock
+                        currentScene.SceneFunction.Value = SmartVueSceneFunction.SelectClockIconGroup
 
                 End Select
             End If

@@ -206,7 +206,7 @@ Partial Public Class SmartVueSceneConfigurator
         RemoveHandler enm.StartBase.ValueChanged, AddressOf SmartVueEnumerationBaseValueChanged
       Next
 
-      For Each scene In m_SceneManager.RootScenes
+      For Each scene As SmartVueScene In m_SceneManager.RootScenes
         RemoveSceneHandlers(scene)
       Next
 
@@ -293,7 +293,7 @@ Partial Public Class SmartVueSceneConfigurator
     End If
 
     epeSmartVueModelType.CustomEnumItems.Clear()
-    For Each model In smartVueModels
+    For Each model As String In smartVueModels
       ' Each entry is read as "name;value", for example "Model;3" gives the name Model and the
       ' value 3. An entry without a second field, or with a non-numeric one, throws here.
       Dim name = Split(model, ";")(0)
@@ -320,7 +320,7 @@ Partial Public Class SmartVueSceneConfigurator
 
     ' The grid gets a fixed number of rows once per load, and the enumeration view only rewrites
     ' their contents. Running this loop again would add more rows.
-    For index = 0 To MaximumEnumerationMembers - 1
+    For index As Integer = 0 To MaximumEnumerationMembers - 1
       dgvEnumMembers.Rows.Add()
     Next
 
@@ -345,7 +345,7 @@ Partial Public Class SmartVueSceneConfigurator
       End If
     Next
 
-    For Each scene In m_SceneManager.RootScenes
+    For Each scene As SmartVueScene In m_SceneManager.RootScenes
       AddSceneBranch(scene, utwMenu.Nodes("Scenes"), -1, False, False)
     Next
 
@@ -403,10 +403,10 @@ Partial Public Class SmartVueSceneConfigurator
 
     ' Cleared so that only the function tab chosen below is shown.
     utabFunction.SelectedTab = Nothing
-    If scene.SceneType = SmartVueSceneType.Menu OrElse scene.SceneType = SmartVueSceneType.Menu_P OrElse scene.SceneType = SmartVueSceneType.UpOneLevel Then
+    If scene.SceneType = SmartVueSceneType.SubMenu OrElse scene.SceneType = SmartVueSceneType.Menu_P OrElse scene.SceneType = SmartVueSceneType.UpOneLevel Then
       utabMain.SelectedTab = utabpSubMenu.Tab
       LoadConditions(epeMenuSceneCondition)
-      ogbSceneMenu.Text = IIf(scene.SceneType = SmartVueSceneType.Menu OrElse scene.SceneType = SmartVueSceneType.Menu_P, "Menu Scene", "Up One Level Scene")
+      ogbSceneMenu.Text = IIf(scene.SceneType = SmartVueSceneType.SubMenu OrElse scene.SceneType = SmartVueSceneType.Menu_P, "Menu Scene", "Up One Level Scene")
       ogbSceneMenu.ObjectToBind = scene
       Exit Sub
     End If
@@ -423,21 +423,21 @@ Partial Public Class SmartVueSceneConfigurator
   Private Sub InitializeSceneControls(ByVal scene As SmartVueScene)
     LayoutLogic.SuspendLayout(SplitContainer2.Panel2)
     Select Case scene.SceneFunction.Value
-      Case SmartVueSceneFunction.Normal
+      Case SmartVueSceneFunction.NormalDisplay
         InitializeControlsInNormalDisplay(scene)
-      Case SmartVueSceneFunction.EditLocal, SmartVueSceneFunction.EditRemote
+      Case SmartVueSceneFunction.EditWithUpAndDown, SmartVueSceneFunction.DisplayEditWithUpAndDown
         InitializeControlsInEditDisplay(scene)
       Case SmartVueSceneFunction.EditInternalConfiguration
         InitializeControlsInEditInternalConfiguration(scene)
-      Case SmartVueSceneFunction.Password
+      Case SmartVueSceneFunction.PasswordValidation
         InitializeControlsInPasswordDisplay()
       Case SmartVueSceneFunction.ChangeRegister
         InitializeControlsInChangeRegisterDisplay()
-      Case SmartVueSceneFunction.HardwareInfo
+      Case SmartVueSceneFunction.ShowHardwareInfo
         InitializeControlsInHardwareInfoDisplay()
-      Case SmartVueSceneFunction.StringEnumeration
+      Case SmartVueSceneFunction.SelectStringEnumeration
         InitializeControlsInStringEnumerationDisplay()
-      Case SmartVueSceneFunction.EnumerationValueSelection
+      Case SmartVueSceneFunction.SelectValueEnumeration
         InitializeControlsInValueEnumerationDisplay(scene)
       Case SmartVueSceneFunction.EditDateTime
         InitializeControlsInEditDateTimeDisplay(scene)
@@ -460,7 +460,7 @@ Partial Public Class SmartVueSceneConfigurator
         InitializeDelayRegisterControls(CType(register, SmartVueDelayRegister))
       Case SmartVueRegisterType.Enumeration
         InitializeEnumerationRegisterControls(CType(register, SmartVueEnumRegister))
-      Case SmartVueRegisterType.Validity
+      Case SmartVueRegisterType.EnumValidityBitField
         InitializeValidityBitFieldRegisterControls(CType(register, SmartVueValidityBitRegister))
       Case SmartVueRegisterType.Value
         InitializeValueRegisterControls(CType(register, SmartVueValueRegister))
@@ -474,7 +474,7 @@ Partial Public Class SmartVueSceneConfigurator
     'fill values and member names field of datagridview
     Dim currentValue = [enum].StartBase.Value
     ' Every grid row is rewritten, so the fixed row count limits how many members are shown.
-    For index = 0 To dgvEnumMembers.Rows.Count - 1
+    For index As Integer = 0 To dgvEnumMembers.Rows.Count - 1
       If index < [enum].Members.Count Then
         dgvEnumMembers.Rows(index).Cells("MemberValue").Value = currentValue
         dgvEnumMembers.Rows(index).Cells("MemberName").Value = [enum].Members(index)

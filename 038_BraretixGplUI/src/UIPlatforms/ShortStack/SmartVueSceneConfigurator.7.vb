@@ -90,7 +90,7 @@ Namespace UIPlatforms.ShortStack
             ' follow LoadRegisters.
             epeSceneRegisters.CustomEnumItems.Insert(0, New CustomEnumItem(0, "No values", "No values", New SmartVueValueHolder(0)))
 
-            If scene.SceneType = SmartVueSceneType.CurrentSpaceTemp Then
+            If scene.SceneType = SmartVueSceneType.DisplaySpaceTemperature Then
 
                 ' DefaultRegisters(0), (1) and (2) are paired with space temp, humidity and CO2
                 ' here and in the calibrate scenes; keep both places in step.
@@ -99,14 +99,14 @@ Namespace UIPlatforms.ShortStack
                 epeSceneRegisters.CustomEnumItems.Add(currentSpaceTempDisplayRegister)
                 ogbSceneParameters.Text = "Display Space Temp Scene"
 
-            ElseIf scene.SceneType = SmartVueSceneType.CurrentHumidity Then
+            ElseIf scene.SceneType = SmartVueSceneType.DisplayRelativeHumidity Then
 
                 Dim currentHumidityDisplayRegister As CustomEnumItem = New CustomEnumItem(Me.m_SceneManager.DefaultRegisters(1))
                 currentHumidityDisplayRegister.DisplayMode = CustomEnumDisplayMode.CustomName
                 epeSceneRegisters.CustomEnumItems.Add(currentHumidityDisplayRegister)
                 ogbSceneParameters.Text = "Display Relative Humidity Scene"
 
-            ElseIf scene.SceneType = SmartVueSceneType.CurrentCO2 Then
+            ElseIf scene.SceneType = SmartVueSceneType.DisplayCO2 Then
 
                 Dim currentCo2DisplayRegister As CustomEnumItem = New CustomEnumItem(Me.m_SceneManager.DefaultRegisters(2))
                 currentCo2DisplayRegister.DisplayMode = CustomEnumDisplayMode.CustomName
@@ -142,7 +142,7 @@ Namespace UIPlatforms.ShortStack
             utabFunction.SelectedTab = utabDisplayOrEdit.Tab
 
             ' Any function other than EditScene is titled as display and edit.
-            If scene.SceneFunction.Value = SmartVueSceneFunction.EditScene Then
+            If scene.SceneFunction.Value = SmartVueSceneFunction.EditWithUpAndDown Then
                 ogbSceneParameters.Text = "Edit Scene"
             Else
                 ogbSceneParameters.Text = "Display and Edit Scene"
@@ -187,7 +187,7 @@ Namespace UIPlatforms.ShortStack
             Me.epeEditedSceneRegisters.DisplayMode = CType(IIf(scene.SceneType = SmartVueSceneType.CheckProxyKey, PropertyEditorDisplayMode.Readonly, PropertyEditorDisplayMode.Standard), PropertyEditorDisplayMode)
             ' The edited registers editor is shown only for DisplayAndEditScene; a plain edit
             ' scene uses the scene registers alone.
-            Me.epeEditedSceneRegisters.ProgrammerVisible = (scene.SceneFunction.Value = SmartVueSceneFunction.DisplayAndEditScene)
+            Me.epeEditedSceneRegisters.ProgrammerVisible = (scene.SceneFunction.Value = SmartVueSceneFunction.DisplayEditWithUpAndDown)
             Me.tpeSceneRegisters.ProgrammerVisible = False
             ' Calibrate scenes hide the real-time edit option and its label.
             Me.bpeEditRealTime.ProgrammerVisible = CType(IIf(scene.SceneType = SmartVueSceneType.CalibrateSpaceTemp OrElse scene.SceneType = SmartVueSceneType.CalibrateHumidity OrElse scene.SceneType = SmartVueSceneType.CalibrateCO2, False, True), Boolean)
@@ -226,19 +226,19 @@ Namespace UIPlatforms.ShortStack
 
             utabFunction.SelectedTab = utabDisplayOrEdit.Tab
 
-            If scene.SceneType = SmartVueSceneType.InternalAdjustContrast Then
+            If scene.SceneType = SmartVueSceneType.AdjustContrast Then
 
                 ogbSceneParameters.Text = "Adjust Contrast Scene"
                 ' Each call binds a new property named after the setting; for any other scene type
                 ' the previous binding stays in place.
                 tpeSceneRegisters.ObjectToBind = New GenericProperty(Of String)(Nothing, "", "Contrast")
 
-            ElseIf scene.SceneType = SmartVueSceneType.InternalEditSubnetId Then
+            ElseIf scene.SceneType = SmartVueSceneType.EditSubnetId Then
 
                 ogbSceneParameters.Text = "Edit Subnet ID Scene"
                 tpeSceneRegisters.ObjectToBind = New GenericProperty(Of String)(Nothing, "", "Subnet ID")
 
-            ElseIf scene.SceneType = SmartVueSceneType.InternalAdjustMotionSensitivity Then
+            ElseIf scene.SceneType = SmartVueSceneType.AdjustMotionSensitivity Then
 
                 ogbSceneParameters.Text = "Adjust Motion Sensitivity Scene"
                 tpeSceneRegisters.ObjectToBind = New GenericProperty(Of String)(Nothing, "", "Motion Sensitivity")

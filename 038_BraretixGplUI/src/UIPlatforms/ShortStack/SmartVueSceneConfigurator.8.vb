@@ -417,7 +417,7 @@ Partial Public Class SmartVueSceneConfigurator
             ' a scene whose function is Display. With no selection or any other tag, they are left
             ' out.
             If Me.utwMenu.SelectedNodes.Count > 0 AndAlso TypeOf DirectCast(Me.utwMenu.SelectedNodes(0), UltraTreeNode).Tag Is SmartVueScene AndAlso _
-               DirectCast(DirectCast(Me.utwMenu.SelectedNodes(0), UltraTreeNode).Tag, SmartVueScene).SceneFunction.Value = SmartVueSceneFunction.Display Then
+               DirectCast(DirectCast(Me.utwMenu.SelectedNodes(0), UltraTreeNode).Tag, SmartVueScene).SceneFunction.Value = SmartVueSceneFunction.NormalDisplay Then
                 'Add formats
                 Dim description = EnumTools.GetEnumMemberDescription(GetType(SmartVueDateTimeFormat), SmartVueDateTimeFormat.MonthAndDay)
                 editor.CustomEnumItems.Add(New CustomEnumItem(CType(SmartVueDateTimeFormat.MonthAndDay, Long), description, description, New SmartVueValueHolder(SmartVueDateTimeFormat.MonthAndDay)))
