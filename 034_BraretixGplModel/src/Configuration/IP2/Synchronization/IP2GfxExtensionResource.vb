@@ -371,7 +371,7 @@ Namespace Configuration.IP2.Synchronization
                 propertyAttributes.AddAttribute(resource.MacAddress, New JsonPropertyNameAttribute("mac-address"))
                 propertyAttributes.AddAttribute(resource.Points, New JsonPropertyNameAttribute("points"))
                 ' Points are serialized as a JSON object instead of an array.
-                propertyAttributes.AddAttribute(resource.Points, New JsonCollectionRepresentationAttribute(JsonCollectionRepresentation.Object))
+                propertyAttributes.AddAttribute(resource.Points, New JsonCollectionRepresentationAttribute(JsonCollectionRepresentation.AsKeyMap))
             End If
         End Sub
     End Class

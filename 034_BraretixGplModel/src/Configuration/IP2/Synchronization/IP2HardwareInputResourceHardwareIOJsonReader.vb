@@ -62,7 +62,7 @@ Namespace Configuration.IP2.Synchronization
                 Case prop Is ObjectToRead.ObjectUnit : Return ObjectToRead.ObjectType = Network.Data.Bacnet.ObjectType.analogInput
                 ' Depends on SignalInterpretation already holding the JSON value, which is why it
                 ' is read first.
-                Case prop Is ObjectToRead.ThermistorType : Return ObjectToRead.SignalInterpretation.Value = CFGIP.BacnetIPInputSignalInterpretation.ThermistorUnit
+                Case prop Is ObjectToRead.ThermistorType : Return ObjectToRead.SignalInterpretation.Value = CFGIP.BacnetIPInputSignalInterpretation.Thermistor
                 Case Else : Return True
             End Select
 

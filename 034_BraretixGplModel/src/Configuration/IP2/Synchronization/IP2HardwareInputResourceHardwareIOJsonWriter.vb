@@ -46,7 +46,7 @@ Namespace Configuration.IP2.Synchronization
                 Case prop Is ObjectToWrite.ObjectUnit : Return ObjectToWrite.ObjectType = Network.Data.Bacnet.ObjectType.analogInput
                 ' Same rule as the reader, so a thermistor type is only exchanged for
                 ' ThermistorUnit.
-                Case prop Is ObjectToWrite.ThermistorType : Return ObjectToWrite.SignalInterpretation.Value = CFGIP.BacnetIPInputSignalInterpretation.ThermistorUnit
+                Case prop Is ObjectToWrite.ThermistorType : Return ObjectToWrite.SignalInterpretation.Value = CFGIP.BacnetIPInputSignalInterpretation.Thermistor
                 Case Else : Return True
             End Select
 
@@ -143,8 +143,8 @@ Namespace Configuration.IP2.Synchronization
             ' The "state-text" property is only written for configured resources with one of these
             ' two interpretations; otherwise it is left out entirely.
             If ObjectToWrite.IsConfigured AndAlso
-               {CFGIP.BacnetIPInputSignalInterpretation.ActiveInactive,
-                CFGIP.BacnetIPInputSignalInterpretation.NumberOfStates}.Contains(ObjectToWrite.SignalInterpretation.Value) Then
+               {CFGIP.BacnetIPInputSignalInterpretation.Digital,
+                CFGIP.BacnetIPInputSignalInterpretation.MultiLevel}.Contains(ObjectToWrite.SignalInterpretation.Value) Then
 
                 Dim AllStateTextsArray = GetStateTextArray()
 
@@ -168,7 +168,7 @@ Namespace Configuration.IP2.Synchronization
 
             Select Case ObjectToWrite.SignalInterpretation.Value
 
-                Case CFGIP.BacnetIPInputSignalInterpretation.ActiveInactive
+                Case CFGIP.BacnetIPInputSignalInterpretation.Digital
                     ' Two fallback texts are supplied. At most two entries are written: index 0 as
                     ' false, index 1 as true.
                     Dim states = EnumStatesHelper.GetStatesFromFormat(ObjectToWrite.ResourceFormat, ObjectToWrite.Project, {"Inactive", "Active"})
@@ -176,7 +176,7 @@ Namespace Configuration.IP2.Synchronization
                         stateTextDictionary.Add(stateIdx <> 0, states(stateIdx))
                     Next
 
-                Case CFGIP.BacnetIPInputSignalInterpretation.NumberOfStates
+                Case CFGIP.BacnetIPInputSignalInterpretation.MultiLevel
                     ' States are numbered from 1, e.g. three states -> values 1, 2, 3.
                     Dim max = 1
                     For Each state In EnumStatesHelper.GetStatesFromFormat(ObjectToWrite.ResourceFormat, ObjectToWrite.Project)

@@ -213,7 +213,7 @@ Namespace Configuration.IP2.Synchronization
                     Return False
                 Case prop Is ObjectToRead.PersistBinaryStats
                     ' Binary stats are read only for pulse signal types.
-                    Return ObjectToRead.SignalType.Value = BacnetIPOutputSignalType.Pulse
+                    Return ObjectToRead.SignalType.Value = BacnetIPOutputSignalType.PulseWidthModulation
                 Case prop Is ObjectToRead.CovIncrement
                     ' The COV increment applies only to analog outputs; minimum on and off times
                     ' only to binary outputs.
@@ -273,7 +273,7 @@ Namespace Configuration.IP2.Synchronization
 
             Select Case True
                 Case prop Is ObjectToWrite.PersistBinaryStats
-                    Return ObjectToWrite.SignalType.Value = BacnetIPOutputSignalType.Pulse
+                    Return ObjectToWrite.SignalType.Value = BacnetIPOutputSignalType.PulseWidthModulation
                 Case prop Is ObjectToWrite.CovIncrement
                     Return ObjectToWrite.ObjectType = ObjectType.AnalogOutput
                 Case prop Is ObjectToWrite.ObjectUnit

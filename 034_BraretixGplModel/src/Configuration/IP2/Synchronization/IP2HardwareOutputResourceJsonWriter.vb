@@ -107,7 +107,7 @@ Namespace Configuration.IP2.Synchronization
         Private Sub WriteStateTexts(rootNode As JContainer)
             ' "state-text" is written only for configured outputs with an analog or binary signal
             ' type. All other outputs get no state-text property at all.
-            If ObjectToWrite.IsConfigured AndAlso {BacnetIPOutputSignalType.ANALOG_OUTPUT, BacnetIPOutputSignalType.BINARY_OUTPUT}.Contains(ObjectToWrite.SignalType.Value) Then
+            If ObjectToWrite.IsConfigured AndAlso {BacnetIPOutputSignalType.Analog0To10Volts, BacnetIPOutputSignalType.Digital}.Contains(ObjectToWrite.SignalType.Value) Then
                 Dim array = GetStateTextArray()
                 DirectCast(JsonTools.CreatePropertyFromPath(rootNode, "state-text"), JProperty).Value = array
             End If
@@ -117,7 +117,7 @@ Namespace Configuration.IP2.Synchronization
             Dim array As New JArray()
             Dim dict As New Generic.Dictionary(Of Object, String)
             Select Case ObjectToWrite.SignalType.Value
-                Case BacnetIPOutputSignalType.ANALOG_OUTPUT, BacnetIPOutputSignalType.BINARY_OUTPUT
+                Case BacnetIPOutputSignalType.Analog0To10Volts, BacnetIPOutputSignalType.Digital
                     ' At most two entries are read, with "Inactive" and "Active" passed as the
                     ' default names. If the format yields fewer states, the array is shorter.
                     Dim states = EnumStatesHelper.GetStatesFromFormat(ObjectToWrite.ResourceFormat, ObjectToWrite.Project, {"Inactive", "Active"})

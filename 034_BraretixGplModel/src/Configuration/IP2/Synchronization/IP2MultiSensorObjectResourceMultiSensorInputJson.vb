@@ -43,7 +43,7 @@ Namespace Configuration.IP2.Synchronization
                     ' this is infortunate, as it cast doubt on the descriptor, sending unexpected notifications/modifications
                     ' => only read the units if the magnitude descriptor is selected
                     ' the units are still programatically changable 
-                    Return ObjectToRead.ObjectType = ObjectType.Magnitude
+                    Return ObjectToRead.ObjectType = ObjectType.AnalogInput
 
                 Case Else
                     Return True
@@ -56,7 +56,7 @@ Namespace Configuration.IP2.Synchronization
         ''' </summary>
         Protected Overrides Sub ReadFormatFromJContainer(rootNode As JContainer)
             Select Case ObjectToRead.ObjectType
-                Case ObjectType.Magnitude
+                Case ObjectType.AnalogInput
                     ' note that we use Braretix.Iot.Drivers.MultiSensor.ObjectUnit.Value to set the Unit.GpiUnitConvert, while we use the value of the ObjectUnit output from ObjectToRead
                     ' we do load the magnitude resource "manually" so that we can set it;
                     ' we can be certain that it will be correctly loaded as the Magnitude type has a proper default unit 
@@ -71,7 +71,7 @@ Namespace Configuration.IP2.Synchronization
         ''' </summary>
         Protected Overrides Function ShouldReadFormat() As Boolean
             Return ObjectToRead.ResourceFormat Is Nothing OrElse
-                (ObjectToRead.ObjectType = ObjectType.Magnitude AndAlso TypeOf ObjectToRead.ResourceFormat Is EngineeringUnitsFormat)
+                (ObjectToRead.ObjectType = ObjectType.AnalogInput AndAlso TypeOf ObjectToRead.ResourceFormat Is EngineeringUnitsFormat)
         End Function
     End Class
 
@@ -111,7 +111,7 @@ Namespace Configuration.IP2.Synchronization
                     ' this is infortunate, as it cast doubt on the descriptor, sending unexpected notifications/modifications
                     ' => only write the units if the magnitude descriptor is selected
                     ' the units are still programatically changable
-                    Return ObjectToWrite.ObjectType = ObjectType.Magnitude
+                    Return ObjectToWrite.ObjectType = ObjectType.AnalogInput
 
                 Case Else
                     Return True

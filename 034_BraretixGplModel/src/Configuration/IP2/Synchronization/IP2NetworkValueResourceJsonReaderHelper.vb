@@ -42,6 +42,17 @@ Namespace Configuration.IP2.Synchronization
         End Function
 
         ''' <summary>
+        '''  Gets the rest component request uri pattern of a remote device request; without the end anchor
+        '''  when anchorAtEnd is False, so that URIs of the device's objects match too.
+        ''' </summary>
+        Public Shared Function GetUriPattern(objectToRead As IP2BacnetRemoteDeviceResource, requestName As String, anchorAtEnd As Boolean) As String
+            Dim requestInfo As DeviceRestComponentRequestInfo = DeviceRestComponent.GetComponentRequestFromObject(objectToRead.DevicePlatform, objectToRead, requestName)
+            If requestInfo Is Nothing Then Return Nothing
+            Dim pattern As String = DeviceRestComponent.MakeAbsoluteUri(DeviceRestComponent.FormatParameters(requestInfo.Uri, GetUriPatternFormatParameters(), True))
+            Return If(anchorAtEnd, pattern & "$", pattern)
+        End Function
+
+        ''' <summary>
         ''' Each call builds a new dictionary. The "propertyIdentifier" key is the URI placeholder,
         ''' while its captured group is named by PropertyIdentifierGroupName.
         ''' </summary>
