@@ -44,7 +44,7 @@ Namespace Configuration.IP2.Synchronization
                     ' "Is" compares references, so only this object's own property instances match
                     ' these cases.
                     Case prop Is Me.ObjectToWrite.ColorManagement
-                        Return Me.ObjectToWrite.OutputType.Value = LightAndSunblindOutputType.Color
+                        Return Me.ObjectToWrite.OutputType.Value = LightAndSunblindOutputType.Rgb
                     Case prop Is Me.ObjectToWrite.DimmingManagement
                         Return Me.ObjectToWrite.ObjectType = ObjectType.AnalogOutput
                     Case prop Is Me.ObjectToWrite.FadeTime
@@ -154,7 +154,7 @@ Namespace Configuration.IP2.Synchronization
         Private Sub WriteStateTexts(ByVal rootNode As JContainer)
             ' State texts are written only for the Binary output type. An empty array writes no
             ' state-text element at all.
-            If Me.ObjectToWrite.OutputType.Value = LightAndSunblindOutputType.Binary Then
+            If Me.ObjectToWrite.OutputType.Value = LightAndSunblindOutputType.Light230V Then
                 Dim array As JArray = Me.GetStateTextArray()
                 If array.Count > 0 Then
                     CType(JsonTools.CreatePropertyFromPath(rootNode, "state-text"), JProperty).Value = array
