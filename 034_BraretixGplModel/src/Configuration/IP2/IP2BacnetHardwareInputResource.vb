@@ -124,7 +124,7 @@ Namespace Configuration.IP2
 
     Public Sub New(index As Integer)
       MyBase.New(index)
-      m_ConfigurationDataHandler = New IP2ResourceGenericConfigurationDataHandler(Of IP2HardwareInputGfxConfigurationAnalyzer)(Me)
+      m_ConfigurationDataHandler = New IP2ResourceGenericConfigurationDataHandler(Of ChangeDetection.IP2HardwareInputGfxConfigurationAnalyzer)(Me)
       Me.InitializeBindingManager()
     End Sub
 
@@ -138,7 +138,7 @@ Namespace Configuration.IP2
       MyBase.New(info, context)
       ' The handler and the binding manager are NonSerialized, so the deserialization constructor
       ' must rebuild them just as the index constructor does.
-      m_ConfigurationDataHandler = New IP2ResourceGenericConfigurationDataHandler(Of IP2HardwareInputGfxConfigurationAnalyzer)(Me)
+      m_ConfigurationDataHandler = New IP2ResourceGenericConfigurationDataHandler(Of ChangeDetection.IP2HardwareInputGfxConfigurationAnalyzer)(Me)
       Me.InitializeBindingManager()
     End Sub
 
