@@ -114,7 +114,7 @@ Namespace Configuration.IP2.Synchronization
             Select Case scene.Section
                 Case SmartVueSceneSection.MainRollingScenes
                     section &= "main-rolling-scenes"
-                Case SmartVueSceneSection.QuickEditScenes
+                Case SmartVueSceneSection.QuickEdit
                     section &= "quick-edit-scenes"
                 Case SmartVueSceneSection.MenuScenes
                     section &= "menu-scenes"
@@ -170,7 +170,7 @@ Namespace Configuration.IP2.Synchronization
             ' target fall back to the menu-button target, which is written even when it is 0.
             If parameters.TimeOutScene.Value <> 0 Then
                 JsonTools.WriteElementValueFromPath(sceneNode, "timeout-scene", CInt(parameters.TimeOutScene.Value))
-            ElseIf scene.SceneFunction.Value = SmartVueSceneFunction.Register Then
+            ElseIf scene.SceneFunction.Value = SmartVueSceneFunction.ChangeRegister Then
                 JsonTools.WriteElementValueFromPath(sceneNode, "timeout-scene", CInt(parameters.MenuButtonScene.Value))
             End If
 
@@ -209,7 +209,7 @@ Namespace Configuration.IP2.Synchronization
 
         Private Sub WriteSceneValue(sceneNode As JContainer, scene As SmartVueScene)
             ' Only date/time, text and text-scene functions carry a value key.
-            Dim functionSupportingValue As SmartVueSceneFunction() = {SmartVueSceneFunction.DateTime, SmartVueSceneFunction.Text, SmartVueSceneFunction.TextScene}
+            Dim functionSupportingValue As SmartVueSceneFunction() = {SmartVueSceneFunction.EditDateTime, SmartVueSceneFunction.Text, SmartVueSceneFunction.TextScene}
             If Not functionSupportingValue.Contains(scene.SceneFunction.Value) Then Exit Sub
 
             WriteValueHolder("value", scene.SceneValue.Value, sceneNode)
@@ -239,7 +239,7 @@ Namespace Configuration.IP2.Synchronization
                 value = 127
             ElseIf scene.SceneValue.Value Is ObjectToWrite.SceneManager.DefaultRegisters(9) Then
                 ' Default register 9 gives 124 for time-and-date and 125 for every other format.
-                If scene.DateTimeFormat.Value = SmartVueDateTimeFormat.TimeAndDate Then
+                If scene.DateTimeFormat.Value = SmartVueDateTimeFormat.DateHoursMinutes Then
                     value = 124
                 Else
                     value = 125
@@ -256,14 +256,14 @@ Namespace Configuration.IP2.Synchronization
 
         Private Sub WriteScenePassword(sceneNode As JContainer, scene As SmartVueScene)
             ' The password key is written only for password scenes.
-            If scene.SceneFunction.Value <> SmartVueSceneFunction.Password Then Exit Sub
+            If scene.SceneFunction.Value <> SmartVueSceneFunction.PasswordValidation Then Exit Sub
 
             JsonTools.WriteElementValueFromPath(sceneNode, "password", scene.Password.Value)
         End Sub
 
         Private Sub WriteSceneChangeRegisterInformation(sceneNode As JContainer, scene As SmartVueScene)
             ' The change-register value is written only for register scenes.
-            If scene.SceneFunction.Value <> SmartVueSceneFunction.Register Then Exit Sub
+            If scene.SceneFunction.Value <> SmartVueSceneFunction.ChangeRegister Then Exit Sub
 
             JsonTools.WriteElementValueFromPath(sceneNode, "change-register-value", scene.ChangeRegisterValue.Value)
         End Sub
