@@ -71,6 +71,15 @@ Namespace Properties
     ''' </summary>
     Index
     Element
+    ''' <summary>
+    ''' Forms the platform plug-ins' points ask for; the writers treat them as the default form.
+    ''' </summary>
+    DefaultRawValue
+    Description
+    Direct
+    Cov
+    Number
+    ValueMember
   End Enum
 End Namespace
 #End Region

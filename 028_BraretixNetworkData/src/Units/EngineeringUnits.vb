@@ -125,6 +125,12 @@ Namespace Units
         CarbonDioxide = 96
         Humidity = 29
         IlluminanceInLux = 37
+        ''' <summary>
+        ''' Names the M-Bus plug-in gives units: EU_95 is no units; kWhReverseRate3 is an M-Bus
+        ''' unit no file settles (a value from the proprietary range, chosen).
+        ''' </summary>
+        EU_95 = 95
+        kWhReverseRate3 = 50003
     End Enum
 
 End Namespace

@@ -229,5 +229,24 @@ Public Enum ResourceMode
     BacnetMstp                      = 60 * 2 ^ 11
     Modbus                          = 61 * 2 ^ 11
 
+    ''' <summary>
+    ''' Modes the platform plug-ins (EnOcean, NLight, ByteLight) name. No file settles their values:
+    ''' Discrete and Sensor, which are added together, take the last numbers of the field; the others
+    ''' set the sign bit, which no other mode uses, beside a number of the field.
+    ''' </summary>
+    Discrete                        = 62 * 2 ^ 11
+    Sensor                          = 63 * 2 ^ 11
+    BACnetIP1                       = -2 ^ 31 + 1 * 2 ^ 11
+    BACnetMSTP1                     = -2 ^ 31 + 2 * 2 ^ 11
+    Executable                      = -2 ^ 31 + 3 * 2 ^ 11
+    Exportable                      = -2 ^ 31 + 4 * 2 ^ 11
+    MultiChannel                    = -2 ^ 31 + 5 * 2 ^ 11
+    Named                           = -2 ^ 31 + 6 * 2 ^ 11
+    Network                         = -2 ^ 31 + 7 * 2 ^ 11
+    Monitor                         = -2 ^ 31 + 8 * 2 ^ 11
+    Unique                          = -2 ^ 31 + 9 * 2 ^ 11
+    Use                             = -2 ^ 31 + 10 * 2 ^ 11
+    Managed                         = -2 ^ 31 + 11 * 2 ^ 11
+
 End Enum
 End Namespace

@@ -9,6 +9,10 @@ Public Enum InstructionGenerationMode
     WriteValue      = 2 ^ 1
     ''' <summary> The name the SmartSense compilation uses for WriteValue. </summary>
     [Set]           = WriteValue
+    ''' <summary>
+    ''' The multi-value-point pass the EnOcean device block skips. No file settles the value: the next bit.
+    ''' </summary>
+    MVPOperation    = 2 ^ 2
 
 End Enum
 End Namespace

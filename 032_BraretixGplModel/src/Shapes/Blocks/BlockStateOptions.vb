@@ -25,5 +25,17 @@ Namespace Shapes.Blocks
     ''' All = 1 + 2 + 4 + 8 + 32 = 47; Resource (16) is not included, so All does not select it.
     ''' </summary>
     All = (Links + Formats + Visibility + Collapsibility + PageSetup)
+    ''' <summary>
+    ''' Options the M-Bus device block names. No file settles their values: the next free bits.
+    ''' </summary>
+    InputsOutputs = 2048
+    BarSegments = 4096
+    ''' <summary>
+    ''' Options the EnOcean device block names. No file settles their values: the next free bits.
+    ''' </summary>
+    AnnotationText = 8192
+    Port = 16384
+    Geometry = 32768
+    Text = 65536
   End Enum
 End Namespace
