@@ -8,5 +8,6 @@ Namespace Properties
     AsKeyMap
     AsIndexMap
     AsPositionMap
+    Collapsed
   End Enum
 End Namespace

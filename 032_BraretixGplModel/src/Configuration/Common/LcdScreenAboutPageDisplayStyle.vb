@@ -25,5 +25,6 @@ Namespace Configuration.Common
         ''' <summary> The IP controller's own About screen, which the IP2 LCD does not offer. </summary>
         <Description("Show IP information")>
         IP
+        None = 9
     End Enum
 End Namespace

@@ -31,5 +31,6 @@ Namespace Configuration.Common
 
         <Description("All")>
         All = 9
+        Rgb = 10
     End Enum
 End Namespace

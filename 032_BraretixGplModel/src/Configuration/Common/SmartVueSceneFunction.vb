@@ -103,6 +103,8 @@ Namespace Configuration.Common
 		ReadRegister = 29
 		<Description("Clear Motion")>
 		ClearMotion = 30
+		Text = 31
+		TextScene = 32
 		' ShortStack configurator names
 		<Description("Perform Action")>
 		PerformAction = 500

@@ -62,6 +62,7 @@ Namespace Configuration.IP
         <DCDescription("Minutes")> Minutes = 1
         <DCDescription("Hours")> Hours = 2
         <DCDescription("Days")> Days = 3
+        Milliseconds = 4
     End Enum
 
     Public Enum BacnetIPTimerDirection

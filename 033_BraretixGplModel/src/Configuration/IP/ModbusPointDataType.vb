@@ -48,5 +48,7 @@ Namespace Configuration.IP
         ''' </summary>
         <Description("Update State")> Update
 
+        Uint8Field = 10
+        Uint16Field = 11
     End Enum
 End Namespace
