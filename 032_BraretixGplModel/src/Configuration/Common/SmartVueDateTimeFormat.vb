@@ -36,5 +36,7 @@ Namespace Configuration.Common
 
         <Description("Date, hours and minutes")>
         DateHoursMinutes
+        ' Bacnet configurator names
+        [text]
     End Enum
 End Namespace

@@ -197,6 +197,19 @@ Namespace Configuration.Common
             Return 0
         End Function
 
+        ''' <summary>
+        ''' The icon ranges an icon register offers to an enumeration filter: none for other registers.
+        ''' </summary>
+        Public Function GetSupportedIconRanges() As List(Of SmartVueIconRange)
+            Dim ranges As New List(Of SmartVueIconRange)
+            If Me.m_IconType Is Nothing Then Return ranges
+            ranges.Add(SmartVueIconRange.Standard)
+            ranges.Add(SmartVueIconRange.Blink)
+            ranges.Add(SmartVueIconRange.Navigation)
+            ranges.Add(SmartVueIconRange.BlinkNavigation)
+            Return ranges
+        End Function
+
     End Class
 
 

@@ -8,5 +8,7 @@ Public Enum SmartVueIconRange
     <System.ComponentModel.Description("Blink")> Blink
     <System.ComponentModel.Description("Navigation")> Navigation
     <System.ComponentModel.Description("Blink Navigation")> BlinkNavigation
+    ' Bacnet configurator names
+    None
 End Enum
 End Namespace

@@ -24,5 +24,7 @@ Namespace Configuration.Common
         LightFlow = 6
         <Description("Sensor Input")>
         Sensor_Input = 7
+        ' Bacnet configurator names
+        SmartVueInput = 8
     End Enum
 End Namespace

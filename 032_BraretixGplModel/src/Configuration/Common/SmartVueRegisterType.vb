@@ -21,6 +21,12 @@ Namespace Configuration.Common
 
         <Description("Enumeration validity")>
         EnumValidityBitField
+        ' Bacnet configurator names
+        AnalogInput
+        EnumerationList
+        LimitCosseur
+        StaticEnumeration
+        Validity
     End Enum
 
 End Namespace

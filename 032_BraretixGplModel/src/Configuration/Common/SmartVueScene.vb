@@ -299,6 +299,17 @@ Namespace Configuration.Common
       End Set
     End Property
 
+    Private m_EnumerationFilterIconRange As New GenericProperty(Of SmartVueIconRange)(Me, "EnumerationFilterIconRange", SmartVueIconRange.None)
+
+    Public Property EnumerationFilterIconRange As GenericProperty(Of SmartVueIconRange)
+      Get
+        Return m_EnumerationFilterIconRange
+      End Get
+      Set(value As GenericProperty(Of SmartVueIconRange))
+        m_EnumerationFilterIconRange = value
+      End Set
+    End Property
+
     Private m_Password As New GenericProperty(Of Int32)(Me, "Password", 0)
 
     Public Property Password As GenericProperty(Of Int32)

@@ -103,5 +103,51 @@ Namespace Configuration.Common
 		ReadRegister = 29
 		<Description("Clear Motion")>
 		ClearMotion = 30
+	    ' Bacnet configurator names
+	    Alarm = 31
+	    Blinds = 32
+	    Clock = 33
+	    CommandEnumerationArray = 34
+	    CommandEnumerationRegister = 35
+	    CommandIconFunctionArray1 = 36
+	    CommandIconFunctionArray10 = 45
+	    DateTimeEdition = 46
+	    [Datetime] = 47
+	    Display = 48
+	    DisplayAndEditScene = 49
+	    DisplayEditValue = 50
+	    DisplayInfo = 51
+	    EcoVue = 52
+	    Edit = 53
+	    EditLocal = 54
+	    EditRemote = 55
+	    EditScene = 56
+	    EditSetting = 57
+	    EditValue = 58
+	    EnumerationValueSelection = 59
+	    ExtendedDisplay = 60
+	    FanHoneywell = 61
+	    FanSpeed = 62
+	    HardwareInfo = 63
+	    HardwareInformation = 64
+	    HtHoneywell = 65
+	    HvacMode = 66
+	    HvacModeHoneywell = 67
+	    Light = 68
+	    Lights = 69
+	    MainRolling = 70
+	    Normal = 71
+	    Occupancy = 72
+	    Password = 73
+	    PerformAction = 74
+	    RegisterSetup = 75
+	    SelectGroupEnumeration = 76
+	    StringEnumeration = 77
+	    Temperature = 78
+	    TemperatureOffset = 79
+	    Unit = 80
+	    UseRotarySelector = 81
+	    ValidateChildScene = 82
+	    ValueEnumeration = 83
 	End Enum
 End Namespace

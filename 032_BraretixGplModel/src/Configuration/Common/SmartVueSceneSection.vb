@@ -7,5 +7,13 @@ Namespace Configuration.Common
 		QuickEdit = 1
 		MenuScenes = 2
 		AdvancedMenuScenes = 3
+	    ' Bacnet configurator names
+	    Advanced = 4
+	    Alarms = 5
+	    Application = 6
+	    Custom = 7
+	    Scenes = 8
+	    Submenu = 9
+	    Undefined = 10
 	End Enum
 End Namespace

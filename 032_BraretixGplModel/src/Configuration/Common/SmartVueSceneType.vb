@@ -33,5 +33,57 @@ Namespace Configuration.Common
 		AlarmValueClock
 		Schedule
 		LabelTemperature
+	    ' Bacnet configurator names
+	    AddressDeviceSelect
+	    AdjustBacklight
+	    AdvancedCondition
+	    AdvancedScene
+	    Brightness
+	    CalibrateRelativeHumidity
+	    CalibrationPassiveHumi
+	    CalibrationTemp
+	    CheckProxyKey
+	    Co2
+	    ContrastSelect
+	    CurrentCO2
+	    CurrentHumidity
+	    CurrentSpaceTemp
+	    DateAndTime
+	    DisplaySpaceCO2
+	    DisplaySpaceRH
+	    DisplaySpaceTemp
+	    Enumeration
+	    EnumerationBacnet
+	    [Exit]
+	    ExitRegister
+	    Group
+	    HardwareInfo
+	    InfoOnly
+	    InternalAdjustContrast
+	    InternalAdjustMotionSensitivity
+	    InternalEditSubnetId
+	    Menu
+	    Menu_P
+	    MotionSensitivity
+	    MotionSensitivitySelect
+	    PassiveActive
+	    PassiveCO2
+	    PassiveInfo
+	    Program
+	    [ReadOnly]
+	    Screen
+	    ScrollNoSelect
+	    Scrollable
+	    SmartVueVerifiesProgramPassword
+	    StDate
+	    StRh
+	    StText
+	    SubnetIDSelect
+	    UpLevel
+	    UpOneLevel
+	    ValidationPassword
+	    ZoneCalibrationCo2
+	    ZoneCalibrationHumidity
+	    ZoneCalibrationTemp
 	End Enum
 End Namespace

@@ -31,19 +31,19 @@ Partial Public Class SmartVueSceneConfigurator
 
             'Add button menu
             Case "NormalDisplay"
-                AddNewScene(SmartVueSceneType.Normal, SmartVueSceneFunction.DisplayInfo)
+                AddNewScene(SmartVueSceneType.NormalScene, SmartVueSceneFunction.DisplayInfo)
             Case "EditValue"
-                AddNewScene(SmartVueSceneType.Normal, SmartVueSceneFunction.EditValue)
+                AddNewScene(SmartVueSceneType.NormalScene, SmartVueSceneFunction.EditValue)
             Case "DisplayEditValue"
-                AddNewScene(SmartVueSceneType.Normal, SmartVueSceneFunction.DisplayEditValue)
+                AddNewScene(SmartVueSceneType.NormalScene, SmartVueSceneFunction.DisplayEditValue)
             Case "ChangeRegister"
-                AddNewScene(SmartVueSceneType.Normal, SmartVueSceneFunction.ChangeRegister)
+                AddNewScene(SmartVueSceneType.NormalScene, SmartVueSceneFunction.ChangeRegister)
             Case "SelectStringEnumeration"
-                AddNewScene(SmartVueSceneType.Normal, SmartVueSceneFunction.SelectStringEnumeration)
+                AddNewScene(SmartVueSceneType.NormalScene, SmartVueSceneFunction.SelectStringEnumeration)
             Case "SelectValueEnumeration"
-                AddNewScene(SmartVueSceneType.Normal, SmartVueSceneFunction.SelectValueEnumeration)
+                AddNewScene(SmartVueSceneType.NormalScene, SmartVueSceneFunction.SelectValueEnumeration)
             Case "SelectGroupEnumeration"
-                AddNewScene(SmartVueSceneType.Normal, SmartVueSceneFunction.SelectGroupEnumeration)
+                AddNewScene(SmartVueSceneType.NormalScene, SmartVueSceneFunction.SelectGroupEnumeration)
             Case "PasswordValidation"
                 AddNewScene(SmartVueSceneType.PasswordValidation, SmartVueSceneFunction.PasswordValidation)
             Case "Exit"
@@ -66,11 +66,11 @@ Partial Public Class SmartVueSceneConfigurator
             Case "WirelessCommissioning"
                 AddNewScene(SmartVueSceneType.WirelessCommissioning, SmartVueSceneFunction.SelectValueEnumeration)
             Case "EditBaudRate"
-                AddNewScene(SmartVueSceneType.BaudRate, SmartVueSceneFunction.SelectValueEnumeration)
+                AddNewScene(SmartVueSceneType.EditBaudRate, SmartVueSceneFunction.SelectValueEnumeration)
             Case "EditMacAddress"
-                AddNewScene(SmartVueSceneType.MacAddress, SmartVueSceneFunction.DisplayEditValue)
+                AddNewScene(SmartVueSceneType.EditMacAddress, SmartVueSceneFunction.DisplayEditValue)
             Case "EditSubnetId"
-                AddNewScene(SmartVueSceneType.SubnetId, SmartVueSceneFunction.EditSetting)
+                AddNewScene(SmartVueSceneType.EditSubnetId, SmartVueSceneFunction.EditSetting)
             Case "EditDateTime"
                 AddNewScene(SmartVueSceneType.DateAndTime, SmartVueSceneFunction.EditDateTime)
             Case "AdjustContrast"
@@ -150,7 +150,7 @@ Partial Public Class SmartVueSceneConfigurator
         If scene.SceneType = SmartVueSceneType.PassiveInfo OrElse scene.SceneType = SmartVueSceneType.CalibrationTemp Then
             ' Non-metric projects get Fahrenheit; only PassiveInfo and CalibrationTemp scenes get
             ' a unit icon.
-            Dim unitIcon As SmartVueUnit = IIf(Resource.ResourceManager.Project.MeasurementSystem = MeasurementSystem.Metric, SmartVueUnitIcon.Celsius, SmartVueUnitIcon.Fahrenheit)
+            Dim unitIcon As SmartVueUnit = IIf(Resource.ResourceManager.Project.MeasurementSystem = MeasurementSystem.Metric, SmartVueUnitIcon.DegreesCelsius, SmartVueUnitIcon.DegreesFahrenheit)
             scene.UnitIcon.Value = New SmartVueValueHolder(unitIcon)
         End If
 

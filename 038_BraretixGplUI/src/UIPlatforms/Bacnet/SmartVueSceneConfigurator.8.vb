@@ -220,10 +220,10 @@ Namespace UIPlatforms.Bacnet
 
       ' For baud rate and wireless commissioning the string filter is hidden, yet the register
       ' editor switches to RegistersAndSelectors so the constant item added below can be picked.
-      Dim hideAdvancedSceneType As Boolean = scene.SceneType = SmartVueSceneType.BaudRate OrElse
+      Dim hideAdvancedSceneType As Boolean = scene.SceneType = SmartVueSceneType.EditBaudRate OrElse
         scene.SceneType = SmartVueSceneType.WirelessCommissioning
 
-      If scene.SceneType = SmartVueSceneType.BaudRate Then
+      If scene.SceneType = SmartVueSceneType.EditBaudRate Then
         'baud rate
         Dim itemBaudrate As New CustomEnumItem(m_SceneManager.DefaultRegisters(SmartVueDefaultRegisters.BaudRate))
         itemBaudrate.DisplayMode = CustomEnumDisplayMode.NumericValue

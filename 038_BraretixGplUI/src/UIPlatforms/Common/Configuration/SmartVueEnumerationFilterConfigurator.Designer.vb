@@ -56,7 +56,7 @@ Partial Class SmartVueEnumerationFilterConfigurator
         'bpeEnableEnumerationFilter
         '
         Me.bpeEnableEnumerationFilter.AutoResizePropertyNameInContainer = True
-        Me.bpeEnableEnumerationFilter.BindingSourceIndicatorPosition = Braretix.Network.Win.PropertyEditorBindingSourceIndicatorPosition.BeforePropertyName
+        Me.bpeEnableEnumerationFilter.BindingSourceIndicatorPosition = Braretix.Network.Win.PropertyEditorBindingSourceIndicatorPosition.Left
         Me.bpeEnableEnumerationFilter.BitMask = CType(0, Long)
         Me.bpeEnableEnumerationFilter.EditionBackColor = System.Drawing.Color.Empty
         Me.bpeEnableEnumerationFilter.EditionForeColor = System.Drawing.Color.Empty
@@ -92,10 +92,10 @@ Partial Class SmartVueEnumerationFilterConfigurator
         '
         Me.BooleanPropertyEditor1.AutoResizePropertyNameInContainer = True
         Me.BooleanPropertyEditor1.AutoSizePropertyName = False
-        Me.BooleanPropertyEditor1.BindingSourceIndicatorPosition = Braretix.Network.Win.PropertyEditorBindingSourceIndicatorPosition.BeforePropertyName
+        Me.BooleanPropertyEditor1.BindingSourceIndicatorPosition = Braretix.Network.Win.PropertyEditorBindingSourceIndicatorPosition.Left
         Me.BooleanPropertyEditor1.BitMask = CType(0, Long)
         Me.BooleanPropertyEditor1.DesignEditingControlsLeftOffset = 70
-        Me.BooleanPropertyEditor1.EditingStyle = Braretix.Network.Win.BooleanEditingStyle.OptionGroup
+        Me.BooleanPropertyEditor1.EditingStyle = Braretix.Network.Win.BooleanEditingStyle.HorizontalRadioButtons
         Me.BooleanPropertyEditor1.EditionBackColor = System.Drawing.Color.Empty
         Me.BooleanPropertyEditor1.EditionForeColor = System.Drawing.Color.Empty
         Me.BooleanPropertyEditor1.Location = New System.Drawing.Point(3, 3)
@@ -112,7 +112,7 @@ Partial Class SmartVueEnumerationFilterConfigurator
         Me.epeFilterIconRange.AutoResizePropertyNameInContainer = True
         Me.epeFilterIconRange.AutoSizeEditingControl = False
         Me.epeFilterIconRange.AutoSizePropertyName = False
-        Me.epeFilterIconRange.BindingSourceIndicatorPosition = Braretix.Network.Win.PropertyEditorBindingSourceIndicatorPosition.BeforePropertyName
+        Me.epeFilterIconRange.BindingSourceIndicatorPosition = Braretix.Network.Win.PropertyEditorBindingSourceIndicatorPosition.Left
         Me.epeFilterIconRange.DesignEditingControlsLeftOffset = 65
         Me.epeFilterIconRange.EditingControlWidth = 175
         Me.epeFilterIconRange.EditionBackColor = System.Drawing.Color.Empty
@@ -176,7 +176,7 @@ Partial Class SmartVueEnumerationFilterConfigurator
         Me.epeFilterRegisters.AutoResizePropertyNameInContainer = True
         Me.epeFilterRegisters.AutoSizeEditingControl = False
         Me.epeFilterRegisters.AutoSizePropertyName = False
-        Me.epeFilterRegisters.BindingSourceIndicatorPosition = Braretix.Network.Win.PropertyEditorBindingSourceIndicatorPosition.BeforePropertyName
+        Me.epeFilterRegisters.BindingSourceIndicatorPosition = Braretix.Network.Win.PropertyEditorBindingSourceIndicatorPosition.Left
         Me.epeFilterRegisters.DesignEditingControlsLeftOffset = 65
         Me.epeFilterRegisters.EditingControlWidth = 175
         Me.epeFilterRegisters.EditionBackColor = System.Drawing.Color.Empty

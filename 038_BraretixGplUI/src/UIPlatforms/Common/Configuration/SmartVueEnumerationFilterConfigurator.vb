@@ -157,7 +157,7 @@ Public MustInherit Class SmartVueEnumerationFilterConfigurator
                 ' Only validity bit registers that are user-visible and not default are offered.
                 If Not currentRegister.IsDefaultRegister AndAlso currentRegister.IsVisibleToUser AndAlso TypeOf currentRegister Is SmartVueValidityBitRegister Then
                     Dim citm As CustomEnumItem = New CustomEnumItem(currentRegister)
-                    citm.DisplayMode = CustomEnumDisplayMode.ValueAndName
+                    citm.DisplayMode = CustomEnumDisplayMode.DataObject
 
                     .CustomEnumItems.Add(citm)
                 End If
