@@ -40,22 +40,17 @@ Namespace Configuration.Common
 	    AdvancedScene
 	    Brightness
 	    CalibrateRelativeHumidity
-	    CalibrationPassiveHumi
-	    CalibrationTemp
 	    CheckProxyKey
 	    Co2
-	    ContrastSelect
 	    CurrentCO2
 	    CurrentHumidity
 	    CurrentSpaceTemp
-	    DateAndTime
 	    DisplaySpaceCO2
 	    DisplaySpaceRH
 	    DisplaySpaceTemp
 	    Enumeration
 	    EnumerationBacnet
 	    [Exit]
-	    ExitRegister
 	    Group
 	    HardwareInfo
 	    InfoOnly
@@ -65,7 +60,6 @@ Namespace Configuration.Common
 	    Menu
 	    Menu_P
 	    MotionSensitivity
-	    MotionSensitivitySelect
 	    PassiveActive
 	    PassiveCO2
 	    PassiveInfo
@@ -78,12 +72,8 @@ Namespace Configuration.Common
 	    StDate
 	    StRh
 	    StText
-	    SubnetIDSelect
 	    UpLevel
 	    UpOneLevel
 	    ValidationPassword
-	    ZoneCalibrationCo2
-	    ZoneCalibrationHumidity
-	    ZoneCalibrationTemp
 	End Enum
 End Namespace

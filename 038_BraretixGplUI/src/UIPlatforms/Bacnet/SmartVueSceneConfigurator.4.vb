@@ -31,11 +31,11 @@ Partial Public Class SmartVueSceneConfigurator
 
             'Add button menu
             Case "NormalDisplay"
-                AddNewScene(SmartVueSceneType.NormalScene, SmartVueSceneFunction.DisplayInfo)
+                AddNewScene(SmartVueSceneType.NormalScene, SmartVueSceneFunction.NormalDisplay)
             Case "EditValue"
-                AddNewScene(SmartVueSceneType.NormalScene, SmartVueSceneFunction.EditValue)
+                AddNewScene(SmartVueSceneType.NormalScene, SmartVueSceneFunction.EditWithUpAndDown)
             Case "DisplayEditValue"
-                AddNewScene(SmartVueSceneType.NormalScene, SmartVueSceneFunction.DisplayEditValue)
+                AddNewScene(SmartVueSceneType.NormalScene, SmartVueSceneFunction.DisplayEditWithUpAndDown)
             Case "ChangeRegister"
                 AddNewScene(SmartVueSceneType.NormalScene, SmartVueSceneFunction.ChangeRegister)
             Case "SelectStringEnumeration"
@@ -47,38 +47,38 @@ Partial Public Class SmartVueSceneConfigurator
             Case "PasswordValidation"
                 AddNewScene(SmartVueSceneType.PasswordValidation, SmartVueSceneFunction.PasswordValidation)
             Case "Exit"
-                AddNewScene(SmartVueSceneType.ExitRegister, SmartVueSceneFunction.DisplayInfo)
+                AddNewScene(SmartVueSceneType.ExitScene, SmartVueSceneFunction.NormalDisplay)
 
                 'Dynamic Menu (Context Menu or Edit Button Menu)
             Case "DisplaySpaceTemp"
-                AddNewScene(SmartVueSceneType.PassiveInfo, SmartVueSceneFunction.DisplayInfo)
+                AddNewScene(SmartVueSceneType.PassiveInfo, SmartVueSceneFunction.NormalDisplay)
             Case "DisplayRelativeHumidity"
-                AddNewScene(SmartVueSceneType.PassiveActive, SmartVueSceneFunction.DisplayInfo)
+                AddNewScene(SmartVueSceneType.PassiveActive, SmartVueSceneFunction.NormalDisplay)
             Case "DisplayCO2"
-                AddNewScene(SmartVueSceneType.PassiveCO2, SmartVueSceneFunction.DisplayInfo)
+                AddNewScene(SmartVueSceneType.PassiveCO2, SmartVueSceneFunction.NormalDisplay)
             Case "HardwareInfo"
-                AddNewScene(SmartVueSceneType.InfoOnly, SmartVueSceneFunction.HardwareInfo)
+                AddNewScene(SmartVueSceneType.InfoOnly, SmartVueSceneFunction.ShowHardwareInfo)
             Case "CalibrateSpaceTemp"
-                AddNewScene(SmartVueSceneType.CalibrationTemp, SmartVueSceneFunction.EditValue)
+                AddNewScene(SmartVueSceneType.CalibrateSpaceTemp, SmartVueSceneFunction.EditWithUpAndDown)
             Case "CalibrateHumidity"
-                AddNewScene(SmartVueSceneType.CalibrationPassiveHumi, SmartVueSceneFunction.EditValue)
+                AddNewScene(SmartVueSceneType.CalibrateHumidity, SmartVueSceneFunction.EditWithUpAndDown)
             Case "CalibrateCO2"
             Case "WirelessCommissioning"
                 AddNewScene(SmartVueSceneType.WirelessCommissioning, SmartVueSceneFunction.SelectValueEnumeration)
             Case "EditBaudRate"
                 AddNewScene(SmartVueSceneType.EditBaudRate, SmartVueSceneFunction.SelectValueEnumeration)
             Case "EditMacAddress"
-                AddNewScene(SmartVueSceneType.EditMacAddress, SmartVueSceneFunction.DisplayEditValue)
+                AddNewScene(SmartVueSceneType.EditMacAddress, SmartVueSceneFunction.DisplayEditWithUpAndDown)
             Case "EditSubnetId"
-                AddNewScene(SmartVueSceneType.EditSubnetId, SmartVueSceneFunction.EditSetting)
+                AddNewScene(SmartVueSceneType.EditSubnetId, SmartVueSceneFunction.EditInternalConfiguration)
             Case "EditDateTime"
-                AddNewScene(SmartVueSceneType.DateAndTime, SmartVueSceneFunction.EditDateTime)
+                AddNewScene(SmartVueSceneType.EditDateTime, SmartVueSceneFunction.EditDateTime)
             Case "AdjustContrast"
-                AddNewScene(SmartVueSceneType.Brightness, SmartVueSceneFunction.EditSetting)
+                AddNewScene(SmartVueSceneType.Brightness, SmartVueSceneFunction.EditInternalConfiguration)
             Case "AdjustMotionSensitivity"
-                AddNewScene(SmartVueSceneType.MotionSensitivity, SmartVueSceneFunction.EditSetting)
+                AddNewScene(SmartVueSceneType.AdjustMotionSensitivity, SmartVueSceneFunction.EditInternalConfiguration)
             Case "AddSubMenu"
-                AddNewScene(SmartVueSceneType.Group, SmartVueSceneFunction.DisplayInfo)
+                AddNewScene(SmartVueSceneType.Group, SmartVueSceneFunction.NormalDisplay)
 
                 'Register Context Menu Add Register submenu
             Case "AddValueRegister"
@@ -147,14 +147,14 @@ Partial Public Class SmartVueSceneConfigurator
         ' 4; a value beyond the Integer range throws OverflowException.
         scene.Timeout.Value = CInt(Resource.Config.SceneTimeout.Value)
 
-        If scene.SceneType = SmartVueSceneType.PassiveInfo OrElse scene.SceneType = SmartVueSceneType.CalibrationTemp Then
+        If scene.SceneType = SmartVueSceneType.PassiveInfo OrElse scene.SceneType = SmartVueSceneType.CalibrateSpaceTemp Then
             ' Non-metric projects get Fahrenheit; only PassiveInfo and CalibrationTemp scenes get
             ' a unit icon.
             Dim unitIcon As SmartVueUnit = IIf(Resource.ResourceManager.Project.MeasurementSystem = MeasurementSystem.Metric, SmartVueUnitIcon.DegreesCelsius, SmartVueUnitIcon.DegreesFahrenheit)
             scene.UnitIcon.Value = New SmartVueValueHolder(unitIcon)
         End If
 
-        If scene.SceneType = SmartVueSceneType.MotionSensitivity Then
+        If scene.SceneType = SmartVueSceneType.AdjustMotionSensitivity Then
             ' Set after the default timeout so motion-sensitivity scenes always get 600 rather
             ' than the configured scene timeout.
             scene.Timeout.Value = 600

@@ -45,34 +45,34 @@ Namespace UIPlatforms.Bacnet
                         Select Case CType(e.NewValue, SmartVueEnumRegister).IconType
 
                             Case GetType(SmartVueUnitIcon)
-                                selectedScene.SceneFunction.Value = SmartVueSceneFunction.Unit
+                                selectedScene.SceneFunction.Value = SmartVueSceneFunction.SelectUnitIconGroup
 
                             Case GetType(SmartVueFanSpeedIcon)
-                                selectedScene.SceneFunction.Value = SmartVueSceneFunction.FanSpeed
+                                selectedScene.SceneFunction.Value = SmartVueSceneFunction.SelectFanSpeedIconGroup
 
                             Case GetType(SmartVueHvacModeIcon)
-                                selectedScene.SceneFunction.Value = SmartVueSceneFunction.HvacMode
+                                selectedScene.SceneFunction.Value = SmartVueSceneFunction.SelectHvacModeIconGroup
 
                             Case GetType(SmartVueOccupancyIcon)
-                                selectedScene.SceneFunction.Value = SmartVueSceneFunction.Occupancy
+                                selectedScene.SceneFunction.Value = SmartVueSceneFunction.SelectOccupancyIconGroup
 
                             Case GetType(SmartVueEcoVueIcon)
-                                selectedScene.SceneFunction.Value = SmartVueSceneFunction.EcoVue
+                                selectedScene.SceneFunction.Value = SmartVueSceneFunction.SelectEcoVueIconGroup
 
                             Case GetType(SmartVueAlarmIcon)
-                                selectedScene.SceneFunction.Value = SmartVueSceneFunction.Alarm
+                                selectedScene.SceneFunction.Value = SmartVueSceneFunction.SelectAlarmIconGroup
 
                             Case GetType(SmartVueLightIcon)
-                                selectedScene.SceneFunction.Value = SmartVueSceneFunction.Lights
+                                selectedScene.SceneFunction.Value = SmartVueSceneFunction.SelectLightIconGroup
 
                             Case GetType(SmartVueBlindIcon)
-                                selectedScene.SceneFunction.Value = SmartVueSceneFunction.Blinds
+                                selectedScene.SceneFunction.Value = SmartVueSceneFunction.SelectBlindIconGroup
 
                             Case GetType(SmartVueTemperatureIcon)
-                                selectedScene.SceneFunction.Value = SmartVueSceneFunction.TemperatureOffset
+                                selectedScene.SceneFunction.Value = SmartVueSceneFunction.SelectTemperatureIconGroup
 
                             Case GetType(SmartVueClockIcon)
-                                selectedScene.SceneFunction.Value = SmartVueSceneFunction.Clock
+                                selectedScene.SceneFunction.Value = SmartVueSceneFunction.SelectClockIconGroup
 
                         End Select
 

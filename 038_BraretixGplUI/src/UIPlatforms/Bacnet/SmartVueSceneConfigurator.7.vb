@@ -204,23 +204,23 @@ Partial Public Class SmartVueSceneConfigurator
         LayoutLogic.SuspendLayout(SplitContainer2.Panel2)
 
         Select Case currentScene.SceneFunction.Value
-            Case SmartVueSceneFunction.Display
+            Case SmartVueSceneFunction.NormalDisplay
                 InitializeControlsInNormalDisplay(currentScene)
-            Case SmartVueSceneFunction.Edit, SmartVueSceneFunction.UseRotarySelector
+            Case SmartVueSceneFunction.EditWithUpAndDown, SmartVueSceneFunction.UseRotarySelector
                 InitializeControlsInEditDisplay(currentScene)
-            Case SmartVueSceneFunction.RegisterSetup
+            Case SmartVueSceneFunction.EditInternalConfiguration
                 InitializeControlsInEditInternalConfiguration(currentScene)
-            Case SmartVueSceneFunction.Password
+            Case SmartVueSceneFunction.PasswordValidation
                 InitializeControlsInPasswordDisplay()
             Case SmartVueSceneFunction.ChangeRegister
                 InitializeControlsInChangeRegisterDisplay()
-            Case SmartVueSceneFunction.HardwareInfo
+            Case SmartVueSceneFunction.ShowHardwareInfo
                 InitializeControlsInHardwareInfoDisplay()
-            Case SmartVueSceneFunction.StringEnumeration
+            Case SmartVueSceneFunction.SelectStringEnumeration
                 InitializeControlsInStringEnumerationDisplay()
-            Case SmartVueSceneFunction.ValueEnumeration
+            Case SmartVueSceneFunction.SelectValueEnumeration
                 InitializeControlsInValueEnumerationDisplay(currentScene)
-            Case SmartVueSceneFunction.Datetime
+            Case SmartVueSceneFunction.EditDateTime
                 InitializeControlsInEditDateTimeDisplay(currentScene)
             ' Any scene function not listed above is shown as a group enumeration.
             Case Else

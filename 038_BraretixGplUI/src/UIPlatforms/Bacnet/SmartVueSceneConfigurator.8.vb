@@ -20,7 +20,7 @@ Namespace UIPlatforms.Bacnet
     ''' </summary>
     Private Sub InitializeControlsInEditDisplay(scene As SmartVueScene)
       utabFunction.SelectedTab = utabDisplayOrEdit.Tab
-      If scene.SceneFunction.Value = SmartVueSceneFunction.Edit Then
+      If scene.SceneFunction.Value = SmartVueSceneFunction.EditWithUpAndDown Then
         ogbSceneParameters.Text = "Edit Scene"
       Else
         ogbSceneParameters.Text = "Display and Edit Scene"
@@ -48,7 +48,7 @@ Namespace UIPlatforms.Bacnet
 
         ogbSceneParameters.Text = "Edit MAC Address Scene"
 
-      ElseIf scene.SceneType = SmartVueSceneType.ZoneCalibrationTemp Then
+      ElseIf scene.SceneType = SmartVueSceneType.CalibrateSpaceTemp Then
         'smart vuezonecalibration temperature
         Dim itemSpaceTemp As New CustomEnumItem(m_SceneManager.DefaultRegisters(SmartVueDefaultRegisters.SpaceTemperature))
         itemSpaceTemp.DisplayMode = CustomEnumDisplayMode.NumericValue
@@ -57,7 +57,7 @@ Namespace UIPlatforms.Bacnet
 
         ogbSceneParameters.Text = "Calibrate Space Temp Scene"
 
-      ElseIf scene.SceneType = SmartVueSceneType.ZoneCalibrationHumidity Then
+      ElseIf scene.SceneType = SmartVueSceneType.CalibrateHumidity Then
         'smart vuezonecalibration humidity
         Dim itemHumidity As New CustomEnumItem(m_SceneManager.DefaultRegisters(SmartVueDefaultRegisters.RelativeHumidity))
         itemHumidity.DisplayMode = CustomEnumDisplayMode.NumericValue
@@ -66,7 +66,7 @@ Namespace UIPlatforms.Bacnet
 
         ogbSceneParameters.Text = "Calibrate Humidity Scene"
 
-      ElseIf scene.SceneType = SmartVueSceneType.ZoneCalibrationCo2 Then
+      ElseIf scene.SceneType = SmartVueSceneType.CalibrateCO2 Then
         'smart vuezonecalibration co2
         Dim itemCO2 As New CustomEnumItem(m_SceneManager.DefaultRegisters(SmartVueDefaultRegisters.CO2))
         itemCO2.DisplayMode = CustomEnumDisplayMode.NumericValue
@@ -85,21 +85,21 @@ Namespace UIPlatforms.Bacnet
         IIf(scene.SceneType = SmartVueSceneType.ReadOnly, PropertyEditorDisplayMode.Readonly, PropertyEditorDisplayMode.Standard)
       ' The edited-registers editor appears only for Display scenes, which are the "Display and
       ' Edit" kind.
-      epeEditedSceneRegisters.ProgrammerVisible = (scene.SceneFunction.Value = SmartVueSceneFunction.Display)
+      epeEditedSceneRegisters.ProgrammerVisible = (scene.SceneFunction.Value = SmartVueSceneFunction.NormalDisplay)
 
       tpeSceneRegisters.ProgrammerVisible = False
       ' Calibration scenes hide the real-time edit option. Each label's visibility follows its
       ' checkbox.
-      bpeEditRealTime.ProgrammerVisible = IIf(scene.SceneType = SmartVueSceneType.ZoneCalibrationCo2 OrElse scene.SceneType = SmartVueSceneType.ZoneCalibrationHumidity OrElse scene.SceneType = SmartVueSceneType.ZoneCalibrationTemp,
+      bpeEditRealTime.ProgrammerVisible = IIf(scene.SceneType = SmartVueSceneType.CalibrateCO2 OrElse scene.SceneType = SmartVueSceneType.CalibrateHumidity OrElse scene.SceneType = SmartVueSceneType.CalibrateSpaceTemp,
                                              False, True)
-      lblEditRealTime.Visible = IIf(scene.SceneType = SmartVueSceneType.ZoneCalibrationCo2 OrElse scene.SceneType = SmartVueSceneType.ZoneCalibrationHumidity OrElse scene.SceneType = SmartVueSceneType.ZoneCalibrationTemp,
+      lblEditRealTime.Visible = IIf(scene.SceneType = SmartVueSceneType.CalibrateCO2 OrElse scene.SceneType = SmartVueSceneType.CalibrateHumidity OrElse scene.SceneType = SmartVueSceneType.CalibrateSpaceTemp,
                                              False, True)
 
       ' Allow-null is hidden for calibration scenes and also for the address scene, which still
       ' keeps real-time editing.
-      bpeAllowNull.ProgrammerVisible = IIf(scene.SceneType = SmartVueSceneType.ZoneCalibrationCo2 OrElse scene.SceneType = SmartVueSceneType.ZoneCalibrationHumidity OrElse scene.SceneType = SmartVueSceneType.ZoneCalibrationTemp OrElse scene.SceneType = SmartVueSceneType.AddressDeviceSelect,
+      bpeAllowNull.ProgrammerVisible = IIf(scene.SceneType = SmartVueSceneType.CalibrateCO2 OrElse scene.SceneType = SmartVueSceneType.CalibrateHumidity OrElse scene.SceneType = SmartVueSceneType.CalibrateSpaceTemp OrElse scene.SceneType = SmartVueSceneType.AddressDeviceSelect,
                                              False, True)
-      lblAllowNull.Visible = IIf(scene.SceneType = SmartVueSceneType.ZoneCalibrationCo2 OrElse scene.SceneType = SmartVueSceneType.ZoneCalibrationHumidity OrElse scene.SceneType = SmartVueSceneType.ZoneCalibrationTemp OrElse scene.SceneType = SmartVueSceneType.AddressDeviceSelect,
+      lblAllowNull.Visible = IIf(scene.SceneType = SmartVueSceneType.CalibrateCO2 OrElse scene.SceneType = SmartVueSceneType.CalibrateHumidity OrElse scene.SceneType = SmartVueSceneType.CalibrateSpaceTemp OrElse scene.SceneType = SmartVueSceneType.AddressDeviceSelect,
                                              False, True)
 
       epeSceneRegisters.ProgrammerVisible = True
@@ -134,15 +134,15 @@ Namespace UIPlatforms.Bacnet
     ''' </summary>
     Private Sub InitializeControlsInEditInternalConfiguration(scene As SmartVueScene)
       utabFunction.SelectedTab = utabDisplayOrEdit.Tab     'Edit scene uses bool selectors and value selectors
-      If (scene.SceneType = SmartVueSceneType.ContrastSelect) Then
+      If (scene.SceneType = SmartVueSceneType.AdjustContrast) Then
         ogbSceneParameters.Text = "Adjust Contrast Scene"
         ' The GenericProperty is only a label holder with no owner. A scene type other than these
         ' three leaves tpeSceneRegisters bound to whatever it held before.
         tpeSceneRegisters.ObjectToBind = New GenericProperty(Of String)(Nothing, "", "Contrast")
-      ElseIf (scene.SceneType = SmartVueSceneType.SubnetIDSelect) Then
+      ElseIf (scene.SceneType = SmartVueSceneType.EditSubnetId) Then
         ogbSceneParameters.Text = "Edit Subnet ID Scene"
         tpeSceneRegisters.ObjectToBind = New GenericProperty(Of String)(Nothing, "", "Subnet ID")
-      ElseIf (scene.SceneType = SmartVueSceneType.MotionSensitivitySelect) Then
+      ElseIf (scene.SceneType = SmartVueSceneType.AdjustMotionSensitivity) Then
         ogbSceneParameters.Text = "Adjust Motion Sensitivity Scene"
         tpeSceneRegisters.ObjectToBind = New GenericProperty(Of String)(Nothing, "", "Motion Sensitivity")
       End If
