@@ -103,42 +103,47 @@ Namespace Configuration.Common
 		ReadRegister = 29
 		<Description("Clear Motion")>
 		ClearMotion = 30
+		Text = 31
+		TextScene = 32
+		' ShortStack configurator names
+		<Description("Perform Action")>
+		PerformAction = 500
+		<Description("Select Group Enumeration")>
+		SelectGroupEnumeration = 501
 	    ' Bacnet configurator names
-	    Alarm = 31
-	    Blinds = 32
-	    Clock = 33
-	    CommandEnumerationArray = 34
-	    CommandEnumerationRegister = 35
-	    CommandIconFunctionArray1 = 36
-	    CommandIconFunctionArray10 = 45
-	    DateTimeEdition = 46
-	    Display = 48
-	    DisplayAndEditScene = 49
-	    DisplayEditValue = 50
+	    Alarm = 33
+	    Blinds = 34
+	    Clock = 35
+	    CommandEnumerationArray = 36
+	    CommandEnumerationRegister = 37
+	    CommandIconFunctionArray1 = 38
+	    CommandIconFunctionArray10 = 47
+	    DateTimeEdition = 48
+	    Display = 49
+	    DisplayAndEditScene = 50
+	    DisplayEditValue = 51
 	    EcoVue = 52
 	    Edit = 53
 	    EditLocal = 54
 	    EditRemote = 55
 	    EditScene = 56
-	    EditValue = 58
-	    EnumerationValueSelection = 59
-	    ExtendedDisplay = 60
-	    FanHoneywell = 61
-	    HardwareInfo = 63
-	    HardwareInformation = 64
-	    HtHoneywell = 65
-	    HvacMode = 66
-	    HvacModeHoneywell = 67
-	    Light = 68
-	    MainRolling = 70
-	    Normal = 71
-	    Occupancy = 72
-	    Password = 73
-	    PerformAction = 74
-	    SelectGroupEnumeration = 76
-	    StringEnumeration = 77
-	    Temperature = 78
-	    UseRotarySelector = 81
-	    ValidateChildScene = 82
+	    EditValue = 57
+	    EnumerationValueSelection = 58
+	    ExtendedDisplay = 59
+	    FanHoneywell = 60
+	    HardwareInfo = 61
+	    HardwareInformation = 62
+	    HtHoneywell = 63
+	    HvacMode = 64
+	    HvacModeHoneywell = 65
+	    Light = 66
+	    MainRolling = 67
+	    Normal = 68
+	    Occupancy = 69
+	    Password = 70
+	    StringEnumeration = 71
+	    Temperature = 72
+	    UseRotarySelector = 73
+	    ValidateChildScene = 74
 	End Enum
 End Namespace

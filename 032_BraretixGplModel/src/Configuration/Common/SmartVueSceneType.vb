@@ -33,14 +33,20 @@ Namespace Configuration.Common
 		AlarmValueClock
 		Schedule
 		LabelTemperature
+		' ShortStack configurator names
+		AdjustBacklight = 500
+		AdvancedCondition = 501
+		AdvancedScene = 502
+		CheckProxyKey = 503
+		ScrollNoSelect = 504
+		Scrollable = 505
+		SmartVueVerifiesProgramPassword = 506
+		UpOneLevel = 507
+		Menu_P = 508
 	    ' Bacnet configurator names
 	    AddressDeviceSelect
-	    AdjustBacklight
-	    AdvancedCondition
-	    AdvancedScene
 	    Brightness
 	    CalibrateRelativeHumidity
-	    CheckProxyKey
 	    Co2
 	    CurrentCO2
 	    CurrentHumidity
@@ -58,7 +64,6 @@ Namespace Configuration.Common
 	    InternalAdjustMotionSensitivity
 	    InternalEditSubnetId
 	    Menu
-	    Menu_P
 	    MotionSensitivity
 	    PassiveActive
 	    PassiveCO2
@@ -66,14 +71,10 @@ Namespace Configuration.Common
 	    Program
 	    [ReadOnly]
 	    Screen
-	    ScrollNoSelect
-	    Scrollable
-	    SmartVueVerifiesProgramPassword
 	    StDate
 	    StRh
 	    StText
 	    UpLevel
-	    UpOneLevel
 	    ValidationPassword
 	End Enum
 End Namespace
