@@ -110,5 +110,40 @@ Namespace Configuration.Common
 		PerformAction = 500
 		<Description("Select Group Enumeration")>
 		SelectGroupEnumeration = 501
+	    ' Bacnet configurator names
+	    Alarm = 33
+	    Blinds = 34
+	    Clock = 35
+	    CommandEnumerationArray = 36
+	    CommandEnumerationRegister = 37
+	    CommandIconFunctionArray1 = 38
+	    CommandIconFunctionArray10 = 47
+	    DateTimeEdition = 48
+	    Display = 49
+	    DisplayAndEditScene = 50
+	    DisplayEditValue = 51
+	    EcoVue = 52
+	    Edit = 53
+	    EditLocal = 54
+	    EditRemote = 55
+	    EditScene = 56
+	    EditValue = 57
+	    EnumerationValueSelection = 58
+	    ExtendedDisplay = 59
+	    FanHoneywell = 60
+	    HardwareInfo = 61
+	    HardwareInformation = 62
+	    HtHoneywell = 63
+	    HvacMode = 64
+	    HvacModeHoneywell = 65
+	    Light = 66
+	    MainRolling = 67
+	    Normal = 68
+	    Occupancy = 69
+	    Password = 70
+	    StringEnumeration = 71
+	    Temperature = 72
+	    UseRotarySelector = 73
+	    ValidateChildScene = 74
 	End Enum
 End Namespace

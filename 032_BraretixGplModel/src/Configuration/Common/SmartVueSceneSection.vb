@@ -10,5 +10,11 @@ Namespace Configuration.Common
 		' ShortStack configurator names
 		Alarms = 500
 		Scenes = 501
+	    ' Bacnet configurator names
+	    Advanced = 4
+	    Application = 6
+	    Custom = 7
+	    Submenu = 9
+	    Undefined = 10
 	End Enum
 End Namespace

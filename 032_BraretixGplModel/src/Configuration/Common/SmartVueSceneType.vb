@@ -43,5 +43,38 @@ Namespace Configuration.Common
 		SmartVueVerifiesProgramPassword = 506
 		UpOneLevel = 507
 		Menu_P = 508
+	    ' Bacnet configurator names
+	    AddressDeviceSelect
+	    Brightness
+	    CalibrateRelativeHumidity
+	    Co2
+	    CurrentCO2
+	    CurrentHumidity
+	    CurrentSpaceTemp
+	    DisplaySpaceCO2
+	    DisplaySpaceRH
+	    DisplaySpaceTemp
+	    Enumeration
+	    EnumerationBacnet
+	    [Exit]
+	    Group
+	    HardwareInfo
+	    InfoOnly
+	    InternalAdjustContrast
+	    InternalAdjustMotionSensitivity
+	    InternalEditSubnetId
+	    Menu
+	    MotionSensitivity
+	    PassiveActive
+	    PassiveCO2
+	    PassiveInfo
+	    Program
+	    [ReadOnly]
+	    Screen
+	    StDate
+	    StRh
+	    StText
+	    UpLevel
+	    ValidationPassword
 	End Enum
 End Namespace
