@@ -58,7 +58,7 @@ Partial Public Class GplApplication
     Private m_WorkOfflineManager As WorkOfflineManager
     Private m_LandingDocumentPath As String
 #End Region
-    Private Property Logger As Logger
+    Private Property Logger As Logger = LogManager.GetLogger(Logging.LoggerNameProvider.GplApplication)
 
 #Region "Debug Events"
 #Region "Debug Session Starting"

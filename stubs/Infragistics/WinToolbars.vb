@@ -211,7 +211,7 @@ Namespace Infragistics.Win.UltraWinToolbars
                 For Each i In Items : i.ToolTipText = value : Next
             End Set
         End Property
-        Public Property Category As String
+        Public Property Category As String = String.Empty
         Public Property Tag As Object
         Public Property Shortcut As Shortcut
         Public Property DisplayStyle As ToolDisplayStyle
