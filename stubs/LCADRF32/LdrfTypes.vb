@@ -1,8 +1,9 @@
 ' Stand-in for the LonMark LCADRF32 COM library (LCADRF32Lib), which reads binary LonMark resource (DRF)
 ' type files and can't be had here. It answers type trees from the project's XML DRF type files instead
-' (the DrfSet files of 028's XmlCatalog: NVTs/Type and CPTs/Type elements, Nodes/Node children):
+' (the DrfSet files of 028's XmlCatalog: NVTs/Type and CPTs/Type elements, Nodes/Node children, Enums/Enum):
 ' OpenTypeFile gives the file handle that GetNVT/GetCPT take; the tree is then read node by node,
-' depth first, each array element read as a node of its own.
+' depth first, each array element read as a node of its own. A resource file (.typ, .fpt) given to it holds
+' that XML, its root carrying the scope and programId (the program ID template) of its set.
 Imports System.Globalization
 Imports System.Xml.Linq
 
@@ -34,12 +35,50 @@ Namespace LCADRF32Lib
             typeTree = LdrfTypeTreeClass.Open(FindType(fileHandle, "CPTs", typeIndex))
         End Sub
 
-        Private Shared Function FindType(fileHandle As Integer, group As String, typeIndex As Integer) As XElement
+        ''' <summary>Closes a file opened by <see cref="OpenTypeFile"/>.</summary>
+        Public Shared Sub CloseFile(fileHandle As Integer)
+            SyncLock s_Files
+                s_Files(fileHandle) = Nothing
+            End SyncLock
+        End Sub
+
+        ''' <summary>The indexes of the NVTs (or CPTs) of a type file, in file order.</summary>
+        Public Function GetTypeIndexes(fileHandle As Integer, cpts As Boolean) As Integer()
+            Return Root(fileHandle).Descendants(If(cpts, "CPTs", "NVTs")).Elements("Type").Select(Function(x) CInt(x.Attribute("id"))).ToArray()
+        End Function
+
+        ''' <summary>The index of the NVT (or CPT) of that name, 0 when there is none.</summary>
+        Public Function GetTypeIndex(fileHandle As Integer, cpts As Boolean, name As String) As Integer
+            Dim type As XElement = Root(fileHandle).Descendants(If(cpts, "CPTs", "NVTs")).Elements("Type").FirstOrDefault(Function(x) CStr(x.Attribute("name")) = name)
+            Return If(type Is Nothing, 0, CInt(type.Attribute("id")))
+        End Function
+
+        ''' <summary>The enumerations of a type file: index to name.</summary>
+        Public Function GetEnums(fileHandle As Integer) As Dictionary(Of Integer, String)
+            Return Root(fileHandle).Descendants("Enums").Elements("Enum").ToDictionary(Function(x) CInt(x.Attribute("id")), Function(x) CStr(x.Attribute("name")))
+        End Function
+
+        ''' <summary>The members of an enumeration: value to name.</summary>
+        Public Function GetEnumMembers(fileHandle As Integer, enumIndex As Integer) As Dictionary(Of Integer, String)
+            Dim result As New Dictionary(Of Integer, String)
+            For Each enumElement As XElement In Root(fileHandle).Descendants("Enums").Elements("Enum").Where(Function(x) CInt(x.Attribute("id")) = enumIndex)
+                For Each member As XElement In enumElement.Descendants("Member")
+                    result(CInt(member.Value)) = CStr(member.Attribute("name"))
+                Next
+            Next
+            Return result
+        End Function
+
+        Friend Shared Function Root(fileHandle As Integer) As XElement
             Dim file As XElement = Nothing
             SyncLock s_Files
-                If Not s_Files.TryGetValue(fileHandle, file) Then Throw New ArgumentException("Unknown DRF file handle " & fileHandle & ".")
+                If Not s_Files.TryGetValue(fileHandle, file) OrElse file Is Nothing Then Throw New ArgumentException("Unknown DRF file handle " & fileHandle & ".")
             End SyncLock
-            For Each type As XElement In file.Descendants(group).Elements("Type")
+            Return file
+        End Function
+
+        Private Shared Function FindType(fileHandle As Integer, group As String, typeIndex As Integer) As XElement
+            For Each type As XElement In Root(fileHandle).Descendants(group).Elements("Type")
                 If CInt(type.Attribute("id")) = typeIndex Then Return type
             Next
             Throw New ArgumentException("No type " & typeIndex & " in " & group & ".")

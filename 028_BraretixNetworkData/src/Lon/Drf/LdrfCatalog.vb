@@ -1,4 +1,5 @@
 Imports System.IO
+Imports LCADRF32Lib
 
 Namespace Lon.Drf
 
@@ -26,19 +27,44 @@ Namespace Lon.Drf
         End Sub
 
         ''' <summary>
-        ''' Reopens the catalog: the format files (*.fmt, plain text) of the catalog folder and of
-        ''' the added folders. Their scope and program id are those of the standard resource set.
+        ''' Reopens the catalog: the type (*.typ) and functional profile (*.fpt) files of the catalog folder
+        ''' and of the added folders, opened through the LonMark resource library, which gives each its scope
+        ''' and program id; then the format files (*.fmt, plain text), which take those of the type file of
+        ''' the same name beside them, else those of the standard resource set.
         ''' </summary>
         Private Sub OpenCatalog()
+            For Each file As ILdrfFile In m_Files.OfType(Of ILdrfFile)
+                If file.Handle <> 0 Then LdrfTypesClass.CloseFile(file.Handle)
+            Next
             m_Files.Clear()
             Dim folders As New List(Of String)
             folders.Add(DrfManager.LdrfCatalogFilePath)
             folders.AddRange(m_FoldersToAdd)
+            Dim paths As New List(Of String)
             For Each folder As String In folders
-                If Not Directory.Exists(folder) Then Continue For
-                For Each path As String In Directory.GetFiles(folder, "*.fmt", SearchOption.AllDirectories)
+                If Directory.Exists(folder) Then paths.AddRange(Directory.GetFiles(folder, "*.*", SearchOption.AllDirectories))
+            Next
+            For Each path As String In paths
+                Dim extension As String = IO.Path.GetExtension(path).ToLowerInvariant()
+                If extension <> ".typ" AndAlso extension <> ".fpt" Then Continue For
+                Dim handle As Integer = LdrfFileManagerClass.OpenFile(path)
+                Dim scope As Integer
+                Dim programIdTemplate As String = String.Empty
+                Call New LdrfFileManagerClass().GetFileScope(handle, scope, programIdTemplate)
+                If extension = ".typ" Then
+                    m_Files.Add(New LdrfTypeFile(path, CType(scope, FileScope), New ProgramIdInfo(programIdTemplate), Me, handle))
+                Else
+                    m_Files.Add(New LdrfProfileFile(path, CType(scope, FileScope), New ProgramIdInfo(programIdTemplate), Me, handle))
+                End If
+            Next
+            For Each path As String In paths
+                If IO.Path.GetExtension(path).ToLowerInvariant() <> ".fmt" Then Continue For
+                Dim typeFile As TypeFile = m_Files.OfType(Of LdrfTypeFile).FirstOrDefault(Function(f) String.Equals(IO.Path.ChangeExtension(f.FilePath, Nothing), IO.Path.ChangeExtension(path, Nothing), StringComparison.OrdinalIgnoreCase))
+                If typeFile Is Nothing Then
                     m_Files.Add(New LdrfFormatFile(path, FileScope.Standard, ProgramIdInfo.Empty, Me))
-                Next
+                Else
+                    m_Files.Add(New LdrfFormatFile(path, typeFile.Scope, typeFile.ProgramId, Me))
+                End If
             Next
         End Sub
 
