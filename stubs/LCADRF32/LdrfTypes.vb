@@ -93,7 +93,7 @@ Namespace LCADRF32Lib
         Sub GetBitfieldDetails(typeTree As Integer, ByRef bitsIntType As Integer, ByRef enumIndex As Integer, ByRef sign As Integer, ByRef minimum As Integer, ByRef maximum As Integer, ByRef bitCount As Integer, ByRef bitOffset As Integer, ByRef enumType As Integer)
         Sub GetEnumDetails(typeTree As Integer, ByRef enumType As Integer, ByRef index As Integer, ByRef minimum As Integer, ByRef maximum As Integer)
         Sub GetStructUnionDetails(typeTree As Integer, ByRef fieldCount As Integer)
-        Sub GetScalarDetails(typeTree As Integer, ByRef unitType As Integer, ByRef factor As Integer, ByRef divisor As Integer, ByRef offset As Integer, ByRef negate As Integer)
+        Sub GetScalarDetails(typeTree As Integer, ByRef minimum As Integer, ByRef maximum As Integer, ByRef scaleA As Integer, ByRef scaleB As Integer, ByRef scaleC As Integer)
         Sub GetFloatDetails(typeTree As Integer, ByRef minimum As Single, ByRef maximum As Single)
         Sub GetReferenceDetails(typeTree As Integer, ByRef fileScope As Integer, ByRef type As Integer)
     End Interface
@@ -240,18 +240,16 @@ Namespace LCADRF32Lib
         End Sub
 
         ''' <summary>
-        ''' The XML holds LonMark scaling (value = scaleA * 10^scaleB * (raw + scaleC)); it is handed back as
-        ''' factor / divisor with scaleC as the offset.
+        ''' Hands back the raw (unscaled) limits and the LonMark scaling (value = scaleA * 10^scaleB * (raw + scaleC)),
+        ''' in the order 028's ScalarTreeNode takes them; the XML holds the limits scaled.
         ''' </summary>
-        Public Sub GetScalarDetails(typeTree As Integer, ByRef unitType As Integer, ByRef factor As Integer, ByRef divisor As Integer, ByRef offset As Integer, ByRef negate As Integer) Implements LdrfTypeTree.GetScalarDetails
+        Public Sub GetScalarDetails(typeTree As Integer, ByRef minimum As Integer, ByRef maximum As Integer, ByRef scaleA As Integer, ByRef scaleB As Integer, ByRef scaleC As Integer) Implements LdrfTypeTree.GetScalarDetails
             Dim element As XElement = Current(typeTree).Element
-            Dim scaleA As Integer = Number(element, "scaleA")
-            Dim scaleB As Integer = Number(element, "scaleB")
-            unitType = 0
-            factor = If(scaleA = 0, 1, scaleA) * CInt(10 ^ Math.Max(0, scaleB))
-            divisor = CInt(10 ^ Math.Max(0, -scaleB))
-            offset = Number(element, "scaleC")
-            negate = 0
+            scaleA = If(element.Attribute("scaleA") Is Nothing, 1, Number(element, "scaleA"))
+            scaleB = Number(element, "scaleB")
+            scaleC = Number(element, "scaleC")
+            minimum = CInt(Math.Round(Real(element, "min") / (scaleA * 10 ^ scaleB) - scaleC))
+            maximum = CInt(Math.Round(Real(element, "max") / (scaleA * 10 ^ scaleB) - scaleC))
         End Sub
 
         Public Sub GetFloatDetails(typeTree As Integer, ByRef minimum As Single, ByRef maximum As Single) Implements LdrfTypeTree.GetFloatDetails
