@@ -44,6 +44,8 @@ Namespace Lon.Drf
             For Each folder As String In folders
                 If Directory.Exists(folder) Then paths.AddRange(Directory.GetFiles(folder, "*.*", SearchOption.AllDirectories))
             Next
+            ' A folder given beside one of its parents is read once.
+            paths = paths.Select(Function(p) IO.Path.GetFullPath(p)).Distinct().ToList()
             For Each path As String In paths
                 Dim extension As String = IO.Path.GetExtension(path).ToLowerInvariant()
                 If extension <> ".typ" AndAlso extension <> ".fpt" Then Continue For
