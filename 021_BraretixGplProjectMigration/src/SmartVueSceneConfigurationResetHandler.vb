@@ -19,6 +19,10 @@ Public Class SmartVueSceneConfigurationResetHandler
 	End Property
 	Private m_Project As Project
 
+	Public Sub New(project As Project)
+		m_Project = project
+	End Sub
+
 
 	''' <summary>
 	''' Migrates the specified project.

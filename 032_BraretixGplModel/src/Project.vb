@@ -1447,9 +1447,9 @@ Public Class Project
       _ProjectMigrationHandlerTypes IsNot Nothing AndAlso
       _ProjectMigrationHandlerTypes.Count > 0 Then
 
-      For Each handlerType As Type In _ProjectMigrationHandlerTypes
-        CType(Activator.CreateInstance(handlerType), Braretix.Gpl.Model.Compatibility.IProjectMigrationHandler).Execute(Me)
-      Next handlerType
+      For Each handler As IProjectMigrationHandler In GetProjectMigrationHandlers(Me)
+        handler.Execute(Me)
+      Next handler
 
     End If
 

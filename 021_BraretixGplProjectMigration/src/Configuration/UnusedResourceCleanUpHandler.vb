@@ -4,6 +4,7 @@ Imports Braretix.Shared.Collections
 
 Namespace Configuration
     Public MustInherit Class UnusedResourceCleanUpHandler
+        Implements Compatibility.IProjectMigrationHandler
 
 #Region "Fields "
         ''' <summary>
@@ -77,6 +78,13 @@ Namespace Configuration
             Return resource.ResourceUsers.Count > 0
         End Function
         Public MustOverride Function IsProjectCompatible(ByVal project As Project) As Boolean
+
+        ''' <summary>
+        ''' As a migration handler, the clean-up runs on the projects of its platform only.
+        ''' </summary>
+        Public Sub Execute(ByVal project As Project) Implements Compatibility.IProjectMigrationHandler.Execute
+            If IsProjectCompatible(project) Then CleanUp()
+        End Sub
 
 #End Region
 
