@@ -149,7 +149,7 @@ Public Class IPResourceConfigurationManager
 	End Sub
 
 	Protected Overridable Sub InitializeTreeLightAndSunblind(ByVal tree As IList(Of IDisplayableObject))
-		Dim lightAndSunblindComponent As IComponent = CType(Application.DevicePlatform, IPPlatform).DeviceTemplate.GetComponent("BacnetLightAndSunblindModule")
+		Dim lightAndSunblindComponent As DeviceTemplateComponent = CType(Application.DevicePlatform, IPPlatform).DeviceTemplate.GetComponent("BacnetLightAndSunblindModule")
 
 		If lightAndSunblindComponent IsNot Nothing Then
 			Dim lightAndSunblind As IPDisplayableResourceGroup = New IPDisplayableResourceGroup(Me, "Light Sunblind Modules", GetType(BacnetIPLightAndSunblindModuleResource), Application.ProjectManager.Project.ResourceManager)
@@ -223,7 +223,7 @@ Public Class IPResourceConfigurationManager
 	End Sub
 
 	Protected Overridable Sub InitializeTreeLCD(ByVal tree As IList(Of IDisplayableObject))
-		Dim LCDComponent As IComponent = CType(Application.DevicePlatform, IPPlatform).DeviceTemplate.GetComponent("Lcd")
+		Dim LCDComponent As DeviceTemplateComponent = CType(Application.DevicePlatform, IPPlatform).DeviceTemplate.GetComponent("Lcd")
 		If LCDComponent IsNot Nothing Then
 			Dim LCDResourceGroup As IPDisplayableResourceGroup = New IPDisplayableResourceGroup(Me, "LCD", GetType(IPLcdScreenResource), Application.ProjectManager.Project.ResourceManager)
 			LCDResourceGroup.SupportsAddMultiple = False
@@ -241,7 +241,7 @@ Public Class IPResourceConfigurationManager
 
 
 	Protected Overridable Sub InitializeTreeComSensors(ByVal tree As IList(Of IDisplayableObject))
-		Dim smartVueComponent As IComponent = CType(Application.DevicePlatform, IPPlatform).DeviceTemplate.GetComponent("SmartVueModule")
+		Dim smartVueComponent As DeviceTemplateComponent = CType(Application.DevicePlatform, IPPlatform).DeviceTemplate.GetComponent("SmartVueModule")
 
 		If smartVueComponent IsNot Nothing Then
 			Dim ComSensorResourceGroup As IPDisplayableResourceGroup = New IPDisplayableResourceGroup(Me, "ComSensors", GetType(IPSmartVueModuleResource), Application.ProjectManager.Project.ResourceManager)
@@ -269,7 +269,7 @@ Public Class IPResourceConfigurationManager
 	End Sub
 
 	Protected Overridable Sub InitializeTreeMultiSensors(ByVal tree As IList(Of IDisplayableObject))
-		Dim multiSensorComponent As IComponent = CType(Application.DevicePlatform, IPPlatform).DeviceTemplate.GetComponent("MultiSensor")
+		Dim multiSensorComponent As DeviceTemplateComponent = CType(Application.DevicePlatform, IPPlatform).DeviceTemplate.GetComponent("MultiSensor")
 
 		If multiSensorComponent IsNot Nothing Then
 			Dim multiSensorResourceGroup As IPDisplayableResourceGroup = New IPDisplayableResourceGroup(Me, "Multi Sensors", GetType(IPMultiSensorResource), Application.ProjectManager.Project.ResourceManager)
@@ -294,7 +294,7 @@ Public Class IPResourceConfigurationManager
 	End Sub
 
 	Protected Overridable Sub InitializeTreeSubnetExtensions(ByVal tree As IList(Of IDisplayableObject))
-		Dim extensionComponent As IComponent = CType(Application.DevicePlatform, IPPlatform).DeviceTemplate.GetComponent("GenericExtension")
+		Dim extensionComponent As DeviceTemplateComponent = CType(Application.DevicePlatform, IPPlatform).DeviceTemplate.GetComponent("GenericExtension")
 
 		If extensionComponent IsNot Nothing Then
 			Dim extensionResourceGroup As IPDisplayableResourceGroup = New IPDisplayableResourceGroup(Me, "Subnet Extensions", GetType(IPGenericExtensionResource), Application.ProjectManager.Project.ResourceManager)
@@ -320,7 +320,7 @@ Public Class IPResourceConfigurationManager
 	End Sub
 
 	Protected Overridable Sub InitializeTreeENVYSIONDataTree(ByVal tree As IList(Of IDisplayableObject))
-		Dim ENVYSIONDatatreeComponent As IComponent = CType(Application.DevicePlatform, IPPlatform).DeviceTemplate.GetComponent("LogicalTree")
+		Dim ENVYSIONDatatreeComponent As DeviceTemplateComponent = CType(Application.DevicePlatform, IPPlatform).DeviceTemplate.GetComponent("LogicalTree")
 
 		If ENVYSIONDatatreeComponent IsNot Nothing Then
 			' The logical tree resource always lives at index 0.
@@ -539,7 +539,7 @@ Public Class IPResourceConfigurationManager
 	End Sub
 
 	Private Sub SetupValueObjects(displayableResource As DisplayableResource)
-		displayableResource.SupportsDelete = True
+		displayableResource.SupportsRemove = True
 		displayableResource.SupportsChangeFormat = True
 		displayableResource.SupportsImportExport = True
 
@@ -548,7 +548,7 @@ Public Class IPResourceConfigurationManager
 	End Sub
 
 	Private Sub SetupHardwareInputObject(displayableResource As DisplayableResource)
-		displayableResource.SupportsDelete = False
+		displayableResource.SupportsRemove = False
 		displayableResource.SupportsChangeFormat = True
 		displayableResource.SupportsImportExport = True
 
@@ -557,7 +557,7 @@ Public Class IPResourceConfigurationManager
 	End Sub
 
 	Private Sub SetupHardwareOutputObject(displayableResource As DisplayableResource)
-		displayableResource.SupportsDelete = False
+		displayableResource.SupportsRemove = False
 		displayableResource.SupportsChangeFormat = True
 		displayableResource.SupportsImportExport = True
 
@@ -565,12 +565,12 @@ Public Class IPResourceConfigurationManager
 	End Sub
 
 	Private Sub SetupFloatingOutputObject(displayableResource As DisplayableResource)
-		displayableResource.SupportsDelete = True
+		displayableResource.SupportsRemove = True
 		displayableResource.SupportsChangeFormat = True
 	End Sub
 
 	Private Sub SetupHardwareIOModuleObject(displayableResource As DisplayableResource)
-		displayableResource.SupportsDelete = True
+		displayableResource.SupportsRemove = True
 		displayableResource.SupportsChangeFormat = False
 		displayableResource.Actions.Add(New DisplayableObjectAction("AddFloatingPair", "Add Floating Pair", GetFloatingPairImage(), AddressOf OnAddIOModuleFloatingOutputs, AddressOf OnQueryAddIOModuleFloatingOutputs) With {.BeginGroup = True})
 
@@ -579,7 +579,7 @@ Public Class IPResourceConfigurationManager
 		' The earlier True is overridden here. Only the module whose ModuleId equals the
 		' platform's internal module id cannot be deleted, and any module added by the user
 		' can be.
-		displayableResource.SupportsDelete = CType(displayableResource.Resource, BacnetIPIOModuleResource).ModuleId.Value <> iIoModuleComponent.InternalModuleId
+		displayableResource.SupportsRemove = CType(displayableResource.Resource, BacnetIPIOModuleResource).ModuleId.Value <> iIoModuleComponent.InternalModuleId
 
 	End Sub
 
@@ -595,14 +595,14 @@ Public Class IPResourceConfigurationManager
 	End Function
 
 	Private Sub SetupNetworkValueObject(ByVal displayableResource As DisplayableResource)
-		displayableResource.SupportsDelete = True
+		displayableResource.SupportsRemove = True
 		displayableResource.SupportsChangeFormat = True
 		displayableResource.SupportsImportExport = True
 		displayableResource.Actions.Insert(0, New DisplayableObjectAction("Duplicate", "Duplicate...", GplApplication.GetApplicationImage("Copy"), AddressOf OnDuplicateNetWorkValue, AddressOf OnQueryDuplicateNetWorkValue))
 	End Sub
 
 	Private Sub SetupRemoteDeviceObject(displayableResource As DisplayableResource)
-		displayableResource.SupportsDelete = True
+		displayableResource.SupportsRemove = True
 		displayableResource.Actions.Insert(0, New DisplayableObjectAction("Duplicate", "Duplicate...", GplApplication.GetApplicationImage("Copy"), AddressOf OnDuplicateRemoteDevice))
 		' InsertAfter and InsertBefore require actions keyed "Delete" and
 		' "BindToNewConfigurationVariableGroup" to already be in the collection when this
@@ -615,13 +615,13 @@ Public Class IPResourceConfigurationManager
 	End Sub
 
 	Private Sub SetupPidLoopObject(displayableResource As DisplayableResource)
-		displayableResource.SupportsDelete = True
+		displayableResource.SupportsRemove = True
 		displayableResource.SupportsChangeFormat = True
 		displayableResource.SupportsImportExport = True
 	End Sub
 
 	Private Sub SetupPidAnalogValueObject(displayableResource As DisplayableResource)
-		displayableResource.SupportsDelete = False
+		displayableResource.SupportsRemove = False
 		displayableResource.SupportsChangeFormat = False
 
 		SetupBacnetObjectResource(displayableResource)
@@ -630,12 +630,12 @@ Public Class IPResourceConfigurationManager
 
 
 	Private Sub SetupTimerObject(displayableResource As DisplayableResource)
-		displayableResource.SupportsDelete = True
+		displayableResource.SupportsRemove = True
 		displayableResource.SupportsChangeFormat = True
 	End Sub
 
 	Private Sub SetupCalendarObject(displayableResource As DisplayableResource)
-		displayableResource.SupportsDelete = True
+		displayableResource.SupportsRemove = True
 		displayableResource.SupportsChangeFormat = True
 		If displayableResource.SupportsSubObjects Then
 			displayableResource.Actions.Insert(0, New DisplayableObjectAction("ConfigureCalendar", "Build Calendar...", DirectCast(displayableResource.Resource, BacnetIPCalendarResource).GetImage(), AddressOf OnConfigureSchedulesAndCalendars))
@@ -649,7 +649,7 @@ Public Class IPResourceConfigurationManager
 	End Sub
 
 	Private Sub SetupScheduleObject(displayableResource As DisplayableResource)
-		displayableResource.SupportsDelete = True
+		displayableResource.SupportsRemove = True
 		displayableResource.SupportsChangeFormat = True
 		If displayableResource.SupportsSubObjects Then
 			displayableResource.Actions.Insert(0, New DisplayableObjectAction("ConfigureSchedule", "Build Schedule...", DirectCast(displayableResource.Resource, BacnetIPScheduleResource).GetImage(), AddressOf OnConfigureSchedulesAndCalendars))
@@ -659,17 +659,17 @@ Public Class IPResourceConfigurationManager
 	End Sub
 
 	Private Sub SetupInternalVariableObject(displayableResource As DisplayableResource)
-		displayableResource.SupportsDelete = True
+		displayableResource.SupportsRemove = True
 		displayableResource.SupportsChangeFormat = True
 	End Sub
 
 	Private Sub SetupTrendLogObject(displayableResource As DisplayableResource)
-		displayableResource.SupportsDelete = False
+		displayableResource.SupportsRemove = False
 		displayableResource.SupportsChangeFormat = False
 	End Sub
 
 	Protected Overridable Sub SetupNotificationClassObject(displayableResource As DisplayableResource)
-		displayableResource.SupportsDelete = True
+		displayableResource.SupportsRemove = True
 		displayableResource.SupportsChangeFormat = False
 
 		If displayableResource.SupportsSubObjects Then
@@ -684,7 +684,7 @@ Public Class IPResourceConfigurationManager
 	End Sub
 
 	Private Sub SetupModbusDeviceObject(displayableResource As DisplayableResource)
-		displayableResource.SupportsDelete = True
+		displayableResource.SupportsRemove = True
 		displayableResource.SupportsChangeFormat = False
 
 		If displayableResource.SupportsSubObjects Then
@@ -698,7 +698,7 @@ Public Class IPResourceConfigurationManager
 	End Sub
 
 	Private Sub SetupDeviceObject(displayableResource As DisplayableResource)
-		displayableResource.SupportsDelete = False
+		displayableResource.SupportsRemove = False
 		displayableResource.SupportsChangeFormat = False
 		' The device node cannot be renamed, deleted or reformatted.
 		CType(displayableResource, PropertyContainerDisplayableObject).AllowRename = False
@@ -714,7 +714,7 @@ Public Class IPResourceConfigurationManager
 	End Sub
 
 	Private Sub SetupSmartVueModuleObject(displayableResource As DisplayableResource)
-		displayableResource.SupportsDelete = True
+		displayableResource.SupportsRemove = True
 		If displayableResource.SupportsSubObjects Then
 			displayableResource.Actions.Insert(0, New DisplayableObjectAction("ConfigureSmartVueScenes", "Configure Scenes...", DirectCast(displayableResource.Resource, IPSmartVueModuleResource).GetImage(), AddressOf OnConfigureSmartVueScenes))
 			' Same pattern: the former first action starts a new group after the inserted one.
@@ -723,13 +723,13 @@ Public Class IPResourceConfigurationManager
 	End Sub
 
 	Private Sub SetupSmartVueBacnetObject(displayableResource As DisplayableResource)
-		displayableResource.SupportsDelete = False
+		displayableResource.SupportsRemove = False
 		displayableResource.SupportsChangeFormat = True
 		SetupBacnetObjectResource(displayableResource)
 	End Sub
 
 	Private Sub SetupEmailAcount(displayableResource As DisplayableResource)
-		displayableResource.SupportsDelete = True
+		displayableResource.SupportsRemove = True
 		displayableResource.SupportsChangeFormat = False
 		displayableResource.Actions.Add(New DisplayableObjectAction("TestEmailAcountFromPC", "Test From This PC", Braretix.Network.Win.Runtime.ResourceImageManager.GetResourceImage("EmailFromPC"), AddressOf OnTestEmailAcountFromPC) With {.BeginGroup = True})
 		displayableResource.Actions.Add(New DisplayableObjectAction("TestEmailAcountFromDevice", "Test From Device", Braretix.Network.Win.Runtime.ResourceImageManager.GetResourceImage("EmailFromDevice"), AddressOf OnTestEmailAcountFromDevice))
@@ -737,18 +737,18 @@ Public Class IPResourceConfigurationManager
 
 
 	Private Sub SetupMultiSensor(displayableResource As DisplayableResource)
-		displayableResource.SupportsDelete = True
+		displayableResource.SupportsRemove = True
 		displayableResource.SupportsChangeFormat = False
 	End Sub
 
 	Private Sub SetupSunblindOutputObject(displayableResource As DisplayableResource)
-		displayableResource.SupportsDelete = False
+		displayableResource.SupportsRemove = False
 		displayableResource.SupportsChangeFormat = False
 	End Sub
 
 
 	Private Sub SetupMultiSensorObject(displayableResource As DisplayableResource)
-		displayableResource.SupportsDelete = False
+		displayableResource.SupportsRemove = False
 		displayableResource.SupportsChangeFormat = True
 	End Sub
 
@@ -757,26 +757,26 @@ Public Class IPResourceConfigurationManager
 		' One method serves the module and its output and input children. Only the module
 		' itself can be deleted, and its change-format flag is left at its default.
 		If Not TypeOf (CType(displayableResource, PropertyContainerDisplayableObject).Container) Is BacnetIPLightAndSunblindModuleResource Then
-			displayableResource.SupportsDelete = False
+			displayableResource.SupportsRemove = False
 			displayableResource.SupportsChangeFormat = False
 			Exit Sub
 		End If
 
-		displayableResource.SupportsDelete = True
+		displayableResource.SupportsRemove = True
 
 	End Sub
 
 	Private Sub SetupGenericExtensionObject(displayableResource As DisplayableResource)
-		displayableResource.SupportsDelete = True
+		displayableResource.SupportsRemove = True
 	End Sub
 
 	Private Sub SetupLcdScreenObject(displayableResource As DisplayableResource)
-		displayableResource.SupportsDelete = True
+		displayableResource.SupportsRemove = True
 		displayableResource.SupportsChangeFormat = False
 	End Sub
 
 	Private Sub SetupModbusRS485NetworkObject(displayableResource As DisplayableResource)
-		displayableResource.SupportsDelete = True
+		displayableResource.SupportsRemove = True
 		displayableResource.SupportsChangeFormat = False
 	End Sub
 
@@ -952,9 +952,9 @@ Public Class IPResourceConfigurationManager
 		' The number passed to CreateNextResource is derived from the module index. For
 		' example, module Index 0 gives 100 and Index 3 gives 400.
 		Dim externalNumber As Integer = (CType(CType(obj, DisplayableResource).Resource, ResourceUsageInfo).Index + 1) * 100
-		Dim resource As ResourceUsageInfo = Application.ProjectManager.Project.ResourceManager.CreateNextResource(GetType(BacnetIPFloatingOutputResource), Nothing, , ,, externalNumber)
+		Dim resource As ResourceUsageInfo = Application.ProjectManager.Project.ResourceManager.CreateNextResource(GetType(BacnetIPFloatingOutputResource), Nothing, String.Empty, False, 0, externalNumber)
 
-		Application.ProjectManager.Project.ResourceManager.AddRelation(CType(CType(obj, DisplayableResource).Resource, ResourceUsageInfo), resource)
+		Application.ProjectManager.Project.ResourceManager.AddRelation(CType(CType(obj, DisplayableResource).Resource, ResourceUsageInfo), resource, ResourceRelationshipType.Association)
 	End Sub
 
 	Private Sub OnCreateFloatingPair(ByVal action As DisplayableObjectAction, ByVal obj As MultiplePropertyContainerDisplayableObjects)
@@ -1044,9 +1044,9 @@ Public Class IPResourceConfigurationManager
 			' Index 0 gives 101000 and Index 4 gives 105000, which leaves room for the
 			' 999-object limit checked above.
 			Dim externalNumber As Integer = 100000 + (device.Index + 1) * 1000
-			Dim resource As BacnetIPNetworkValueResource = CType(Application.ProjectManager.Project.ResourceManager.CreateNextResource(GetType(BacnetIPNetworkValueResource), Nothing, , ,, externalNumber), BacnetIPNetworkValueResource)
+			Dim resource As BacnetIPNetworkValueResource = CType(Application.ProjectManager.Project.ResourceManager.CreateNextResource(GetType(BacnetIPNetworkValueResource), Nothing, String.Empty, False, 0, externalNumber), BacnetIPNetworkValueResource)
 
-			Application.ProjectManager.Project.ResourceManager.AddRelation(device, resource)
+			Application.ProjectManager.Project.ResourceManager.AddRelation(device, resource, ResourceRelationshipType.Association)
 			resource.Operation.Value = BacnetIPNetworkValueOperation.Read
 
 			resource.Target.Value.DeviceInstance.Value = device.DeviceInstance.Value
@@ -1148,7 +1148,7 @@ Public Class IPResourceConfigurationManager
 				' Without a remote device the start index is 0. With one it is computed from
 				' the device index, so each device's points are numbered in their own range.
 				Dim resourceStartIndex As Integer = If(remoteDevice IsNot Nothing, BacnetIPRemoteDeviceResourceHelper.ComputeRemoteObjectResourceStartIndex(remoteDevice.Index), 0)
-				Dim discoveredPoint As BacnetIPNetworkValueResource = CType(Application.ProjectManager.Project.ResourceManager.CreateNextResource(GetType(BacnetIPNetworkValueResource), Nothing, , , , resourceStartIndex), BacnetIPNetworkValueResource)
+				Dim discoveredPoint As BacnetIPNetworkValueResource = CType(Application.ProjectManager.Project.ResourceManager.CreateNextResource(GetType(BacnetIPNetworkValueResource), Nothing, String.Empty, False, 0, resourceStartIndex), BacnetIPNetworkValueResource)
 
 				discoveredPoint.Operation.Value = BacnetIPNetworkValueOperation.Read
 
@@ -1172,7 +1172,7 @@ Public Class IPResourceConfigurationManager
 				' only in static mode.
 				discoveredPoint.ForceDeviceConfiguration = True
 				If createRemoteDevices Then
-					Application.ProjectManager.Project.ResourceManager.AddRelation(remoteDevice, discoveredPoint)
+					Application.ProjectManager.Project.ResourceManager.AddRelation(remoteDevice, discoveredPoint, ResourceRelationshipType.Association)
 				End If
 			End If
 		Next remoteDeviceObject
@@ -1335,7 +1335,7 @@ Public Class IPResourceConfigurationManager
 		' Both Tls and Starttls map to EnableSsl; any other encryption setting sends without
 		' it.
 		smtpClient.EnableSsl = account.Encryption.Value = IPEmailEncryptionType.Tls OrElse account.Encryption.Value = IPEmailEncryptionType.Starttls
-		smtpClient.Credentials = New Net.NetworkCredential(account.Username.Value, account.Password.Value)
+		smtpClient.Credentials = New System.Net.NetworkCredential(account.Username.Value, account.Password.Value)
 
 		' The test message is sent from the account to itself, so success is reported for that
 		' same address.
@@ -1505,8 +1505,7 @@ Public Class IPResourceConfigurationManager
 		End If
 	End Sub
 
-	Public Overrides Sub OnTreeValidationBegin()
-		MyBase.OnTreeValidationBegin()
+	Public Overridable Sub OnTreeValidationBegin()
 
 		For Each ext As IPUIPlatformExtension In Application.UIPlatform.GetPlatformExtensions().OfType(Of IPUIPlatformExtension)()
 			ext.OnResourceTreeValidationBegin(Me)

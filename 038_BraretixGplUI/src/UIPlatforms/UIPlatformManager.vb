@@ -26,6 +26,12 @@ Namespace UIPlatforms
             RegisterUIPlatform( GetType( NeuronChip.NeuronChipUIPlatform ) )
             RegisterUIPlatform( GetType( Bacnet.BacnetUIPlatform ) )
             RegisterUIPlatform( GetType( ShortStack.ShortStackUIPlatform ) )
+            ' The IP and IP2 UI platforms stand in assemblies that reference this one, so they are
+            ' found by name; one that is not deployed is left out.
+            For Each typeName As String In {"Braretix.Gpl.UI.UIPlatforms.IP.IPUIPlatform, RALNEZO.Gpl.UI.UIPlatforms.IP", "Braretix.Gpl.UI.UIPlatforms.IP2.IP2UIPlatform, RALNEZO.Gpl.UI.UIPlatforms"}
+                Dim uiPlatformType As Type = Type.GetType( typeName, False )
+                If uiPlatformType IsNot Nothing Then RegisterUIPlatform( uiPlatformType )
+            Next
         End Sub
 
         ''' <summary>

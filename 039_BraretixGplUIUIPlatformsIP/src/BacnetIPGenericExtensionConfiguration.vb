@@ -1,0 +1,19 @@
+Imports Braretix.Network.Win.ObjectTree
+
+''' <summary>
+''' Configuration panel of a generic extension in the resource tree.
+''' </summary>
+Public Class BacnetIPGenericExtensionConfiguration
+    Inherits PropertyContainerDynamicUI
+
+    Private m_Application As GplApplication
+    Public ReadOnly Property Application As GplApplication
+        Get
+            Return m_Application
+        End Get
+    End Property
+
+    Sub New(application As GplApplication)
+        m_Application = application
+    End Sub
+End Class
