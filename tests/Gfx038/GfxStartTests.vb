@@ -9,7 +9,7 @@ Public Class GfxStartTests
         If File.Exists(log) Then File.Delete(log)
         Dim info As New ProcessStartInfo("mono", """" & ProgramRun.Beside("RALNEZO.Gpl.UI.exe") & """") With {.UseShellExecute = False}
         info.EnvironmentVariables("MONO_IOMAP") = "all"
-        Using gfx = Process.Start(info)
+        Using machine As New TempFolder(), gfx = StartOnAMachineWithLonWorks(info, machine.Path)
             ' A failed start ends the process (an unhandled error or a refused start); the main window's loop keeps it running.
             Dim ended As Boolean = gfx.WaitForExit(20000)
             If Not ended Then X11.CloseWindow("Generic Vendor GPL Designer")
@@ -19,12 +19,20 @@ Public Class GfxStartTests
             Assert.True(closed, "closing the main window did not end the program")
             Assert.Equal(0, gfx.ExitCode)
         End Using
-        ' This machine has no LonWorks folder (LDRF catalog, common DRF folders) and Mono's settings have no previous version:
-        ' those three are logged; any other exception of the start or the close is a fault.
-        Dim faults = File.ReadAllText(log).Split({"--- EXCEPTION --- "}, StringSplitOptions.None).Skip(1).
-            Where(Function(e) Not (e.Contains("LdrfCatalog.Initialize") OrElse e.Contains("RefreshSandboxRuntimeXmlCatalog") OrElse e.Contains("Main.UpgradeSettings"))).ToList()
+        ' Mono's settings have no previous version to upgrade from: that is logged; any other exception of the start or the close is a fault.
+        Dim faults = File.ReadAllText(log).Split({"--- EXCEPTION --- "}, StringSplitOptions.None).Skip(1).Where(Function(e) Not e.Contains("Main.UpgradeSettings")).ToList()
         Assert.Empty(faults)
     End Sub
+
+    ''' <summary>GFX reads its DRF catalogs from the LonWorks folder the machine's registry names (Mono keeps the registry in files).</summary>
+    Private Shared Function StartOnAMachineWithLonWorks(info As ProcessStartInfo, machine As String) As Process
+        Dim types = Directory.CreateDirectory(Path.Combine(machine, "LonWorks", "types")).FullName
+        File.WriteAllText(Path.Combine(types, "STANDARD.typ"), "<TypeFile scope='0' programId='00:00:00:00:00:00:00:00'><NVTs><Type id='81' name='SNVT_lev_percent' type='SignedLong' size='2' /></NVTs></TypeFile>")
+        Dim key = Directory.CreateDirectory(Path.Combine(machine, "registry", "LocalMachine", "software", "lonworks")).FullName
+        File.WriteAllText(Path.Combine(key, "values.xml"), "<values><value name='LonWorks Path' type='string'>" & Path.Combine(machine, "LonWorks") & "</value></values>")
+        info.EnvironmentVariables("MONO_REGISTRY_PATH") = Path.Combine(machine, "registry")
+        Return Process.Start(info)
+    End Function
 
     ''' <summary>Sends the window manager's close request (WM_DELETE_WINDOW) to a top-level window, as a close box does.</summary>
     Private NotInheritable Class X11

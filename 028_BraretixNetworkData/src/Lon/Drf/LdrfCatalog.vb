@@ -19,9 +19,16 @@ Namespace Lon.Drf
             End Get
         End Property
 
+        ''' <summary>The catalog path set on the manager, else the LonWorks types folder.</summary>
+        Private ReadOnly Property CatalogPath As String
+            Get
+                Return If(String.IsNullOrEmpty(DrfManager.LdrfCatalogFilePath), LonWorksUtils.GetCommonDrfPath(), DrfManager.LdrfCatalogFilePath)
+            End Get
+        End Property
+
         Friend Overrides Sub Initialize()
-            If String.IsNullOrEmpty(DrfManager.LdrfCatalogFilePath) OrElse Not Directory.Exists(DrfManager.LdrfCatalogFilePath) Then
-                Throw New DrfException($"The LDRF catalog path {DrfManager.LdrfCatalogFilePath} does not exist.")
+            If Not Directory.Exists(CatalogPath) Then
+                Throw New DrfException($"The LDRF catalog path {CatalogPath} does not exist.")
             End If
             OpenCatalog()
         End Sub
@@ -38,7 +45,7 @@ Namespace Lon.Drf
             Next
             m_Files.Clear()
             Dim folders As New List(Of String)
-            folders.Add(DrfManager.LdrfCatalogFilePath)
+            folders.Add(CatalogPath)
             folders.AddRange(m_FoldersToAdd)
             Dim paths As New List(Of String)
             For Each folder As String In folders
