@@ -25,7 +25,7 @@ Partial Class DefaultLayoutDocumentView
     Private Sub InitializeComponent()
         Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(DefaultLayoutDocumentView))
         Me.viewPanel = New System.Windows.Forms.Panel()
-        Me.PanelWithDockedListView1 = New Braretix.Gpl.Layout.[Default].Views.PanelWithDockedListView()
+        Me.PanelWithDockedListView1 = New Braretix.Gpl.Layout.[Default].PanelWithDockedListView()
         Me.viewPanel.SuspendLayout()
         Me.SuspendLayout()
         '
@@ -64,6 +64,6 @@ Partial Class DefaultLayoutDocumentView
     End Sub
 
     Friend WithEvents viewPanel As System.Windows.Forms.Panel
-    Friend WithEvents PanelWithDockedListView1 As Braretix.Gpl.Layout.[Default].Views.PanelWithDockedListView
+    Friend WithEvents PanelWithDockedListView1 As Braretix.Gpl.Layout.[Default].PanelWithDockedListView
 End Class
 End Namespace

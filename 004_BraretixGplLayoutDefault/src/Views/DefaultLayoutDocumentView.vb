@@ -236,7 +236,7 @@ Namespace Views
         ''' Unregisters Layout commands
         ''' </summary>
         ''' <remarks></remarks>
-        Public Sub FocusLost() Implements IDocumentView.FocusLost
+        Public Sub FocusLost()
             UnRegisterLayoutDocumentTools()
         End Sub
 
@@ -569,7 +569,7 @@ Namespace Views
                     End If
 
                     'The variable bindings have not the same range as the variable range.
-                    If layoutVariable IsNot Nothing AndAlso Not layoutVariable.OutgoingBindingsAreInSync Then
+                    If layoutVariable IsNot Nothing AndAlso Not layoutVariable.IsInSync Then
                         result.Add(New LayoutNodeErrorInfo(node, valueString, $"Variable '{valueString}' specified value does not comply with all referred configurations.", GetPath(node)) With {.PropertyInError = node.VariableName})
                     End If
 

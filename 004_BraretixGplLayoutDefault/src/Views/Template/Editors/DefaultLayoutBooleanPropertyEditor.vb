@@ -122,6 +122,7 @@ Namespace Views.Template.Editors
                 ' OnVariableOutgoingBindingAreInSyncChanged to this variable. Variable may be
                 ' Nothing when the editor is not bound.
                 m_Variable = Me.LayoutTemplate.VariableManager.GetVariable(Me.ModelObject.VariableName.Value)
+                If m_Variable IsNot Nothing Then AddHandler DirectCast(m_Variable, IBindingSource).IsInSyncChanged, AddressOf OnVariableOutgoingBindingAreInSyncChanged
 
                 ' Applies the current value
                 Try
@@ -152,7 +153,7 @@ Namespace Views.Template.Editors
             m_CommonHandler.OnBoundPropertyLoaded()
         End Sub
 
-        Protected Overrides Sub OnBoundPropertyValueChanged(ByVal sender As Object, ByVal e As PropertyValueChangedEventArgs)
+        Protected Overrides Sub OnBoundPropertyValueChanged(ByVal sender As Object, ByVal e As Braretix.Shared.Properties.PropertyValueChangedEventArgs)
             MyBase.OnBoundPropertyValueChanged(sender, e)
 
             ' Off the UI thread the handler is not notified; this change is dropped, not
@@ -188,13 +189,13 @@ Namespace Views.Template.Editors
             ApplyModelReadOnly(ModelObject.[ReadOnly].Value)
         End Sub
 
-        Private Sub OnVariableOutgoingBindingAreInSyncChanged(sender As Object, e As BindingSourceEventArgs) Handles m_Variable.OutgoingBindingsAreInSyncChanged
+        Private Sub OnVariableOutgoingBindingAreInSyncChanged(sender As Object, e As BindingSourceEventArgs)
             m_CommonHandler.OnVariableOutgoingBindingAreInSyncChanged(sender, e)
         End Sub
 
 #End Region
 
-        Private Sub OnModelPropertyChanged(sender As Object, e As PropertyValueChangedEventArgs) Handles m_ModelObject.PropertyChanged
+        Private Sub OnModelPropertyChanged(sender As Object, e As Braretix.Shared.Properties.PropertyValueChangedEventArgs) Handles m_ModelObject.PropertyChanged
             If (InvokeRequired) Then
                 ' Re-posts the same call to the UI thread and returns at once. The apply then
                 ' happens later, asynchronously.

@@ -121,6 +121,7 @@ Namespace Views.Template.Editors
             If Me.ModelObject IsNot Nothing Then
                 'Setup the associated variable
                 Me.m_Variable = Me.LayoutTemplate.VariableManager.GetVariable(Me.ModelObject.VariableName.Value)
+                If Me.m_Variable IsNot Nothing Then AddHandler DirectCast(Me.m_Variable, IBindingSource).IsInSyncChanged, AddressOf OnVariableOutgoingBindingAreInSyncChanged
 
                 Try
                     ' Keeps OnModelPropertyChanged from reacting to changes this setup may
@@ -154,7 +155,7 @@ Namespace Views.Template.Editors
             Me.CommonHandler.OnBoundPropertyLoaded()
         End Sub
 
-        Protected Overrides Sub OnBoundPropertyValueChanged(sender As Object, e As PropertyValueChangedEventArgs)
+        Protected Overrides Sub OnBoundPropertyValueChanged(sender As Object, e As Braretix.Shared.Properties.PropertyValueChangedEventArgs)
             MyBase.OnBoundPropertyValueChanged(sender, e)
 
             ' A change raised from another thread is not passed to the common handler at all. It
@@ -195,11 +196,11 @@ Namespace Views.Template.Editors
             Me.ApplyModelReadOnly(Me.ModelObject.ReadOnly.Value)
         End Sub
 
-        Private Sub OnVariableOutgoingBindingAreInSyncChanged(sender As Object, e As BindingSourceEventArgs) Handles m_Variable.OutgoingBindingsAreInSyncChanged
+        Private Sub OnVariableOutgoingBindingAreInSyncChanged(sender As Object, e As BindingSourceEventArgs)
             Me.CommonHandler.OnVariableOutgoingBindingAreInSyncChanged(sender, e)
         End Sub
 
-        Private Sub OnModelPropertyChanged(sender As Object, e As PropertyValueChangedEventArgs) Handles m_ModelObject.PropertyChanged
+        Private Sub OnModelPropertyChanged(sender As Object, e As Braretix.Shared.Properties.PropertyValueChangedEventArgs) Handles m_ModelObject.PropertyChanged
             'When a model's property has been changed, apply it if necessary
             If Me.InvokeRequired Then
                 ' Runs this handler again on the UI thread and returns right away. The Apply*

@@ -87,7 +87,7 @@ Namespace Views.Template.Editors
 			Me.UpdateLayoutEditionUnit()
 		End Sub
 
-		Private Sub OnVariableOutgoingBindingAreInSyncChanged(sender As Object, e As BindingSourceEventArgs) Handles m_Variable.OutgoingBindingsAreInSyncChanged
+		Private Sub OnVariableOutgoingBindingAreInSyncChanged(sender As Object, e As BindingSourceEventArgs)
 			Me.CommonHandler.OnVariableOutgoingBindingAreInSyncChanged(sender, e)
 		End Sub
 
@@ -99,6 +99,7 @@ Namespace Views.Template.Editors
 			' stays as it was.
 			If Me.ModelObject Is Nothing = False Then
 				Me.m_Variable = Me.LayoutTemplate.VariableManager.GetVariable(Me.ModelObject.VariableName.Value)
+				If Me.m_Variable IsNot Nothing Then AddHandler DirectCast(Me.m_Variable, IBindingSource).IsInSyncChanged, AddressOf OnVariableOutgoingBindingAreInSyncChanged
 
 				' These handlers are added by hand, not with Handles, so Dispose must remove them
 				' with the same targets.

@@ -99,6 +99,7 @@ Namespace Views.Template.Editors
 
                 ' Assigning the variable hooks its OutgoingBindingsAreInSyncChanged handler.
                 Me.m_Variable = Me.LayoutTemplate.VariableManager.GetVariable(Me.ModelObject.VariableName.Value)
+                If Me.m_Variable IsNot Nothing Then AddHandler DirectCast(Me.m_Variable, IBindingSource).IsInSyncChanged, AddressOf OnVariableOutgoingBindingAreInSyncChanged
 
                 Try
 
@@ -172,7 +173,7 @@ Namespace Views.Template.Editors
 
         End Sub
 
-        Private Sub OnVariableOutgoingBindingAreInSyncChanged(ByVal sender As Object, ByVal e As BindingSourceEventArgs) Handles m_Variable.OutgoingBindingsAreInSyncChanged
+        Private Sub OnVariableOutgoingBindingAreInSyncChanged(ByVal sender As Object, ByVal e As BindingSourceEventArgs)
 
             Me.CommonHandler.OnVariableOutgoingBindingAreInSyncChanged(sender, e)
 

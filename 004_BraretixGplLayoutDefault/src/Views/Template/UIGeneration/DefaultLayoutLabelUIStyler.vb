@@ -14,7 +14,7 @@ Namespace Views.Template.UIGeneration
         ''' A group without a name gets no header. The container is returned as is, and
         ''' NotifyGroupStyled is not raised.
         ''' </summary>
-        Public Overrides Function StyleGroup(uiBuilder As DynamicUIBuilder, propertyEditorsContainer As System.Windows.Forms.Control, propGroup As PropertyGroup, properties As IEnumerable(Of ObjectProperty)) As System.Windows.Forms.Control
+        Public Overrides Function StyleGroup(uiBuilder As DynamicUIBuilder, propertyEditorsContainer As System.Windows.Forms.Control, propGroup As PropertyGroup) As System.Windows.Forms.Control
             If String.IsNullOrEmpty(propGroup.Name) Then
                 Return propertyEditorsContainer
             Else
