@@ -287,9 +287,9 @@ Namespace Player
                         Me.m_ManualChange = False
                     End Try
                 ElseIf e.Tool.Key = "MetricMeasurement" Then
-                    Me.m_LayoutTemplate.MeasurementSystem = MeasurementSystem.Metric
+                    Me.m_LayoutTemplate.MeasurementSystem = Braretix.Network.Data.MeasurementSystem.Metric
                 ElseIf e.Tool.Key = "USMeasurement" Then
-                    Me.m_LayoutTemplate.MeasurementSystem = MeasurementSystem.US
+                    Me.m_LayoutTemplate.MeasurementSystem = Braretix.Network.Data.MeasurementSystem.US
                 End If
             End If
         End Sub
@@ -348,8 +348,8 @@ Namespace Player
                 Try
                     ' Exactly one button ends up checked for Metric or US; any other value leaves
                     ' both unchecked.
-                    CType(Me.utmPlayer.Tools("MetricMeasurement"), StateButtonTool).Checked = e.NewMeasurementSystem = MeasurementSystem.Metric
-                    CType(Me.utmPlayer.Tools("USMeasurement"), StateButtonTool).Checked = e.NewMeasurementSystem = MeasurementSystem.US
+                    CType(Me.utmPlayer.Tools("MetricMeasurement"), StateButtonTool).Checked = e.NewMeasurementSystem = Braretix.Network.Data.MeasurementSystem.Metric
+                    CType(Me.utmPlayer.Tools("USMeasurement"), StateButtonTool).Checked = e.NewMeasurementSystem = Braretix.Network.Data.MeasurementSystem.US
                 Finally
                     Me.m_ManualChange = False
                 End Try

@@ -324,10 +324,10 @@ Namespace Views
                         ' RegisterLayoutDocumentTools.
                         Select Case e.Tool.Key
                             Case "LayoutMetricMeasurement"
-                                m_LayoutTemplate.MeasurementSystem = MeasurementSystem.Metric
+                                m_LayoutTemplate.MeasurementSystem = Braretix.Network.Data.MeasurementSystem.Metric
 
                             Case "LayoutUSMeasurement"
-                                m_LayoutTemplate.MeasurementSystem = MeasurementSystem.US
+                                m_LayoutTemplate.MeasurementSystem = Braretix.Network.Data.MeasurementSystem.US
                         End Select
                     End If
                 End If
@@ -396,8 +396,8 @@ Namespace Views
             Dim importA As ButtonTool = rtool.CreateButtonTool("LayoutImportLayout", "Import Assistant", GplApplication.GetApplicationImage("ImportLayoutLarge"), Sub() ImportLayout())
             Dim protect As ButtonTool = rtool.CreateButtonTool("LayoutProtectLayout", "Protect", GplApplication.GetApplicationImage("UnlockedLarge"), Sub() ProtectLayout())
 
-            Dim Metric As StateButtonTool = rtool.CreateStateTool("LayoutMetricMeasurement", "Metric", GplApplication.GetApplicationImage("MeasurementLarge"), measureSystem = MeasurementSystem.Metric, AddressOf Me.MeasurementSystemToolClick)
-            Dim US As StateButtonTool = rtool.CreateStateTool("LayoutUSMeasurement", "US", GplApplication.GetApplicationImage("MeasurementLarge"), measureSystem = MeasurementSystem.US, AddressOf Me.MeasurementSystemToolClick)
+            Dim Metric As StateButtonTool = rtool.CreateStateTool("LayoutMetricMeasurement", "Metric", GplApplication.GetApplicationImage("MeasurementLarge"), measureSystem = Braretix.Network.Data.MeasurementSystem.Metric, AddressOf Me.MeasurementSystemToolClick)
+            Dim US As StateButtonTool = rtool.CreateStateTool("LayoutUSMeasurement", "US", GplApplication.GetApplicationImage("MeasurementLarge"), measureSystem = Braretix.Network.Data.MeasurementSystem.US, AddressOf Me.MeasurementSystemToolClick)
             Dim measPopup As PopupMenuTool = rtool.CreatePopupTool("LayoutMeasurementPopup", "Measurement System", GplApplication.GetApplicationImage("MeasurementLarge"), New ToolBase() {Metric, US})
 
             Dim manage_schemes As ButtonTool = rtool.CreateButtonTool("LayoutManageSchemes", "Manage Configuration Schemes...", GplApplication.GetApplicationImage("ResourcesViewer"), AddressOf Me.SchemesToolClick)

@@ -92,6 +92,9 @@ Namespace Documents
             ' registration wins for a document matching several types.
             RegisterDocumentSupport(New DrawingDocumentSupport())
             RegisterDocumentSupport(New TextDocumentSupport())
+            ' The layout document (004) references this part, so it is registered by its type name when present.
+            Dim layoutDocumentSupportType As Type = Type.GetType("Braretix.Gpl.Layout.Default.Documents.LayoutDocumentSupport, RALNEZO.Gpl.Layout.Default")
+            If layoutDocumentSupportType IsNot Nothing Then RegisterDocumentSupport(DirectCast(Activator.CreateInstance(layoutDocumentSupportType), IDocumentSupport))
         End Sub
 
         Public Sub RegisterDocumentSupport(documentSupport As IDocumentSupport)

@@ -56,13 +56,13 @@ Namespace Documents.Synchronization
 				For Each scheme In schemes
 					' Names are the prefix plus the scheme's position, e.g. the third scheme
 					' becomes DownloadConfigurationScheme2. Each scheme starts unchecked.
-					Dim currentParameter = New SynchronizationParameter($"{DownloadConfigurationSchemeParameterPrefix}{schemes.IndexOf(scheme)}", scheme.Name.Value, False, SynchronizationParameterOption.ReadWrite) With {.Direction = SynchronizationDirection.Download}
+					Dim currentParameter = New SynchronizationParameter($"{DownloadConfigurationSchemeParameterPrefix}{schemes.IndexOf(scheme)}", scheme.Name.Value, False, SynchronizationParameterOption.RequiresNetworkAccess Or SynchronizationParameterOption.RequiresSavingProject) With {.Direction = SynchronizationDirection.DownloadToDevice}
 					AddParameter(currentParameter)
 					m_ParameterSchemes.Add(currentParameter, scheme)
 				Next
 			Else
 				' Define a default parameter for the whole configuration
-				Dim defaultConfigurationParameter = New SynchronizationParameter(DownloadConfigurationParameterPrefix, "Entire configuration", True, SynchronizationParameterOption.ReadWrite) With {.Direction = SynchronizationDirection.Download}
+				Dim defaultConfigurationParameter = New SynchronizationParameter(DownloadConfigurationParameterPrefix, "Entire configuration", True, SynchronizationParameterOption.RequiresNetworkAccess Or SynchronizationParameterOption.RequiresSavingProject) With {.Direction = SynchronizationDirection.DownloadToDevice}
 				AddParameter(defaultConfigurationParameter)
 			End If
 		End Sub

@@ -314,7 +314,7 @@ Public Class DefaultLayoutTemplate
 
     Private Sub BannerImageContextMenuOpening(ByVal sender As Object, ByVal e As CancelEventArgs)
         ' In approval mode the banner menu is blocked, so the image cannot be changed.
-        If m_DisplayMode = DefaultLayoutDisplayMode.UserApproval Then
+        If m_DisplayMode = DefaultLayoutDisplayMode.Runtime Then
             e.Cancel = True
         End If
     End Sub
@@ -440,7 +440,7 @@ Public Class DefaultLayoutTemplate
     End Sub
 
     Private Sub ContextMenuStrip_Opening(ByVal sender As Object, ByVal e As CancelEventArgs) Handles m_TabControlContextMenu.Opening
-        If m_DisplayMode = DefaultLayoutDisplayMode.UserApproval Then
+        If m_DisplayMode = DefaultLayoutDisplayMode.Runtime Then
             e.Cancel = True
         Else
 
@@ -486,7 +486,7 @@ Public Class DefaultLayoutTemplate
 
     Private Sub explorerBar_ContextMenuInitializing(ByVal sender As Object, ByVal e As UltraWinExplorerBar.CancelableContextMenuInitializingEventArgs)
 
-        If m_DisplayMode = DefaultLayoutDisplayMode.UserApproval Then
+        If m_DisplayMode = DefaultLayoutDisplayMode.Runtime Then
             e.Cancel = True
         Else
             Dim eventItem As UltraExplorerBarItem = e.Item
@@ -710,7 +710,7 @@ Public Class DefaultLayoutTemplate
 
         ' Modes other than UserApproval and Design leave the banner as it is.
         Select Case m_DisplayMode
-            Case DefaultLayoutDisplayMode.UserApproval
+            Case DefaultLayoutDisplayMode.Runtime
                 Me.DisableDefaultBannerImage()
             Case DefaultLayoutDisplayMode.Design
                 Me.EnableDefaultBannerImage()
@@ -854,7 +854,7 @@ Public Class DefaultLayoutTemplate
 
         ' Wizard style hides the tab headers, so a single tab in approval mode shows without a
         ' header strip.
-        If Me.m_DisplayMode = DefaultLayoutDisplayMode.UserApproval AndAlso Me.tabControl.Tabs.Count = 1 Then
+        If Me.m_DisplayMode = DefaultLayoutDisplayMode.Runtime AndAlso Me.tabControl.Tabs.Count = 1 Then
             Me.tabControl.Style = UltraTabControlStyle.Wizard
         Else
             Me.tabControl.Style = UltraTabControlStyle.StateButtons

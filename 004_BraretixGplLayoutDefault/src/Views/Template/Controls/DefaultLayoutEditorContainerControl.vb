@@ -290,9 +290,9 @@ Namespace Views.Template.Controls
                 ' Rebuilt editors take the template's mode at creation. Any mode other than
                 ' Design, including VisualBasic, maps to Runtime.
                 If Me.LayoutTemplate.DisplayMode = DefaultLayoutDisplayMode.Design Then
-                    e.Editor.DisplayMode = PropertyEditorDisplayMode.Design
+                    e.Editor.DisplayMode = PropertyEditorDisplayMode.Standard
                 Else
-                    e.Editor.DisplayMode = PropertyEditorDisplayMode.Runtime
+                    e.Editor.DisplayMode = PropertyEditorDisplayMode.Readonly
                 End If
             End If
         End Sub
@@ -502,7 +502,7 @@ Namespace Views.Template.Controls
 
         Private Sub ContextMenuStrip_Opening(sender As Object, e As CancelEventArgs) Handles m_GroupLabelContextMenu.Opening
             ' Groups cannot be added, inserted, renamed or deleted while in VisualBasic mode.
-            If Me.LayoutTemplate.DisplayMode = DefaultLayoutDisplayMode.VisualBasic Then
+            If Me.LayoutTemplate.DisplayMode = DefaultLayoutDisplayMode.Runtime Then
                 e.Cancel = True
             End If
         End Sub
@@ -603,13 +603,13 @@ Namespace Views.Template.Controls
                     currentEditor = DirectCast(ObjectBindingHelper.FindPropertyEditorControl(Me, Me.m_PropertyGroup(i).Properties(0)), CollectionPropertyEditor)
 
                     If displayMode = DefaultLayoutDisplayMode.Design Then
-                        currentEditor.DisplayMode = PropertyEditorDisplayMode.Design
+                        currentEditor.DisplayMode = PropertyEditorDisplayMode.Standard
                     Else
-                        currentEditor.DisplayMode = PropertyEditorDisplayMode.Runtime
+                        currentEditor.DisplayMode = PropertyEditorDisplayMode.Readonly
                     End If
                 Next
 
-                If displayMode = DefaultLayoutDisplayMode.VisualBasic Then
+                If displayMode = DefaultLayoutDisplayMode.Runtime Then
                     ' Selection is cleared only when switching to VisualBasic mode.
                     Me.ClearSelection()
                 End If

@@ -205,7 +205,7 @@ Namespace Views.Template.Editors
             If Me.InvokeRequired Then
                 ' Runs this handler again on the UI thread and returns right away. The Apply*
                 ' calls below set control properties, which must happen on that thread.
-                Me.BeginInvoke(Sub(s As Object, e1 As Object) Me.OnModelPropertyChanged(s, DirectCast(e1, PropertyValueChangedEventArgs)), sender, e)
+                Me.BeginInvoke(Sub(s As Object, e1 As Object) Me.OnModelPropertyChanged(s, DirectCast(e1, Braretix.Shared.Properties.PropertyValueChangedEventArgs)), sender, e)
                 Return
             End If
 
@@ -275,9 +275,9 @@ Namespace Views.Template.Editors
 
             If [readOnly] Then
                 ' Read-only maps to display-only mode; otherwise the editor is in edit mode.
-                Me.DisplayMode = PropertyEditorDisplayMode.Display_Only
+                Me.DisplayMode = PropertyEditorDisplayMode.Readonly
             Else
-                Me.DisplayMode = PropertyEditorDisplayMode.Edit
+                Me.DisplayMode = PropertyEditorDisplayMode.Standard
             End If
         End Sub
 

@@ -197,7 +197,7 @@ Namespace Views.Template.Editors
 			If [readOnly] = True Then
 				Me.DisplayMode = PropertyEditorDisplayMode.Label
 			Else
-				Me.DisplayMode = PropertyEditorDisplayMode.Editor
+				Me.DisplayMode = PropertyEditorDisplayMode.Standard
 			End If
 		End Sub
 

@@ -258,7 +258,7 @@ Namespace Views.Template.Editors
             If ([readOnly] = True) Then
                 Me.DisplayMode = PropertyEditorDisplayMode.ReadOnly
             Else
-                Me.DisplayMode = PropertyEditorDisplayMode.ReadWrite
+                Me.DisplayMode = PropertyEditorDisplayMode.Standard
             End If
 
         End Sub

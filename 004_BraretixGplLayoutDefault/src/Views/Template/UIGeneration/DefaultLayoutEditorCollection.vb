@@ -11,6 +11,11 @@ Namespace Views.Template.UIGeneration
     Public Class DefaultLayoutEditorCollection
         Inherits ObjectPropertyContainerCollection(Of DefaultLayoutEditorCollectionElement)
 
+        ''' <summary>
+        ''' The template whose editors the collection's elements hold.
+        ''' </summary>
+        Public Property LayoutTemplate As DefaultLayoutTemplate
+
 
         Public Sub New()
             MyBase.New()

@@ -32,7 +32,7 @@ Namespace Views.Template.UIGeneration
             ' properties win over an editor-info value. A property matching none of these gets no
             ' editor unless an EditorCreating handler supplies one.
             Select Case True
-                Case TypeOf boundProp.Value Is Collections.IList AndAlso DirectCast(boundProp, ObjectMember).HasAttribute(Of ManageableCollectionAttribute)(True, True)
+                Case TypeOf boundProp.Value Is System.Collections.IList AndAlso DirectCast(boundProp, ObjectMember).HasAttribute(Of ManageableCollectionAttribute)(True, True)
                     editor = New CollectionPropertyEditor With {.PropertyEditorCreator = Me}
                 Case DirectCast(boundProp, ObjectMember).HasAttribute(Of GroupPropertiesAttribute)(True, True)
                     editor = New CompositePropertyEditor With {.PropertyEditorCreator = Me}
@@ -177,6 +177,12 @@ Namespace Views.Template.UIGeneration
                 Return Properties("EditorInfo")
             End Get
         End Property
+
+        ''' <summary>
+        ''' The template showing the element's editor; hidden from property grids.
+        ''' </summary>
+        <System.ComponentModel.Browsable(False)>
+        Public Property TemplateLayout As DefaultLayoutTemplate
 
         Public Sub New(info As DefaultLayoutEditorInfo)
             MyBase.AddProperty(New GenericProperty(Of DefaultLayoutEditorInfo)(Me, "EditorInfo", info))
