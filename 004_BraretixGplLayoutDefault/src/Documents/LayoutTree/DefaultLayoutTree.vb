@@ -27,6 +27,17 @@ Namespace Documents.LayoutTree
             End Get
         End Property
 
+        Public ReadOnly Property Banner As DefaultLayoutBannerNode
+            Get
+                Dim node = ChildNodes.OfType(Of DefaultLayoutBannerNode)().FirstOrDefault()
+                If node Is Nothing Then
+                    node = New DefaultLayoutBannerNode()
+                    ChildNodes.Add(node)
+                End If
+                Return node
+            End Get
+        End Property
+
         Public Function GetFiles() As Dictionary(Of String, Byte())
             Dim files As New Dictionary(Of String, Byte())
             Me.TraverseNodes(Sub(node)
