@@ -131,7 +131,7 @@ Public Class DefaultLayoutReorderForm
                 If InsertInsideNode(draggedTreeNode, hightLightedTreeNode) Then
                     draggedTreeNode.Reposition(hightLightedTreeNode.Nodes)
                 Else
-                    If m_DrawFilter.DropLinePosition = DropLinePosition.Bottom Then
+                    If m_DrawFilter.DropLinePosition = DropLinePosition.BelowNode Then
                         draggedTreeNode.Reposition(hightLightedTreeNode, Infragistics.Win.UltraWinTree.NodePosition.Next)
                     Else
                         draggedTreeNode.Reposition(hightLightedTreeNode, Infragistics.Win.UltraWinTree.NodePosition.Previous)

@@ -1,0 +1,37 @@
+Imports Braretix.Gpl.Layout.Default.Expressions
+Imports Braretix.Gpl.Model
+Imports Braretix.Gpl.Model.Configuration.Variables
+Imports Braretix.Shared.Expressions
+
+''' <summary>The layout document's scripts (004) reach the project variables through "Variables." under Jint.</summary>
+Public Class LayoutExpressionTests
+
+    Private Shared Function ProjectWithSetpoint() As Project
+        Dim project As New Project()
+        Dim setpoint As New SimpleVariable()
+        setpoint.Name.Value = "Setpoint"
+        project.VariableManager.ChildNodes.Add(setpoint)
+        setpoint.Value.Value = 21
+        Return project
+    End Function
+
+    <Fact>
+    Public Sub ScriptReadsAndWritesAProjectVariable()
+        Dim project As Project = ProjectWithSetpoint()
+        Dim resolver As IExpressionResolver = New JavaScriptExpressionEngine().Resolver
+        Dim parameters = DefaultLayoutExpressionHelper.BuildExpressionParameters(project)
+
+        Assert.Equal(22.0, CDbl(resolver.Resolve(New Expression("Variables.Setpoint + 1"), parameters)))
+        resolver.Resolve(New Expression("Variables.Setpoint = 18"), parameters)
+        Assert.Equal(18.0, CDbl(project.VariableManager.GetVariable("Setpoint").Value.Value))
+    End Sub
+
+    <Fact>
+    Public Sub UnknownVariableFailsTheScript()
+        Dim resolver As IExpressionResolver = New JavaScriptExpressionEngine().Resolver
+        Dim parameters = DefaultLayoutExpressionHelper.BuildExpressionParameters(ProjectWithSetpoint())
+
+        Assert.Throws(Of ExpressionResolveException)(Function() resolver.Resolve(New Expression("Variables.Missing + 1"), parameters))
+    End Sub
+
+End Class
