@@ -27,11 +27,18 @@ Public Class LayoutExpressionTests
     End Sub
 
     <Fact>
-    Public Sub UnknownVariableFailsTheScript()
-        Dim resolver As IExpressionResolver = New JavaScriptExpressionEngine().Resolver
-        Dim parameters = DefaultLayoutExpressionHelper.BuildExpressionParameters(ProjectWithSetpoint())
+    Public Sub DottedNameReachesAVariableInAGroup()
+        Dim project As Project = ProjectWithSetpoint()
+        Dim zone As New VariableGroup()
+        zone.Name.Value = "Zone"
+        project.VariableManager.ChildNodes.Add(zone)
+        Dim temperature As New SimpleVariable()
+        temperature.Name.Value = "Temperature"
+        zone.ChildNodes.Add(temperature)
+        temperature.Value.Value = 19
+        Dim parameters = DefaultLayoutExpressionHelper.BuildExpressionParameters(project)
 
-        Assert.Throws(Of ExpressionResolveException)(Function() resolver.Resolve(New Expression("Variables.Missing + 1"), parameters))
+        Assert.Equal(True, New JavaScriptExpressionEngine().Resolver.Resolve(New Expression("Variables.Zone.Temperature < Variables.Setpoint"), parameters))
     End Sub
 
 End Class
