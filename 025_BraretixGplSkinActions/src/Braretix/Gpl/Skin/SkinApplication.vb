@@ -1055,22 +1055,22 @@ Namespace Global.Braretix.Gpl.Skin
                 ' are clones, so they stay usable even if the store's own bitmaps are disposed. If
                 ' GetObject returns Nothing for a name, the Clone call throws, and the catch in
                 ' ExecuteActions then ends the whole skin pass.
-                _OriginalImages.Add("Toolbox", CType(CType(_DefaultImages.GetObject("Toolbox"), Bitmap).Clone, Bitmap))
-                _OriginalImages.Add("Code Library", CType(CType(_DefaultImages.GetObject("CodeLibrary"), Bitmap).Clone, Bitmap))
-                _OriginalImages.Add("Project Explorer", CType(CType(_DefaultImages.GetObject("Project"), Bitmap).Clone, Bitmap))
-                _OriginalImages.Add("Properties", CType(CType(_DefaultImages.GetObject("Properties"), Bitmap).Clone, Bitmap))
-                _OriginalImages.Add("Error List", CType(CType(_DefaultImages.GetObject("ErrorList"), Bitmap).Clone, Bitmap))
-                _OriginalImages.Add("Statistics", CType(CType(_DefaultImages.GetObject("Statistics"), Bitmap).Clone, Bitmap))
+                _OriginalImages.Add("Toolbox", CType(CType(_DefaultImages.ResourceManager.GetObject("Toolbox"), Bitmap).Clone, Bitmap))
+                _OriginalImages.Add("Code Library", CType(CType(_DefaultImages.ResourceManager.GetObject("CodeLibrary"), Bitmap).Clone, Bitmap))
+                _OriginalImages.Add("Project Explorer", CType(CType(_DefaultImages.ResourceManager.GetObject("Project"), Bitmap).Clone, Bitmap))
+                _OriginalImages.Add("Properties", CType(CType(_DefaultImages.ResourceManager.GetObject("Properties"), Bitmap).Clone, Bitmap))
+                _OriginalImages.Add("Error List", CType(CType(_DefaultImages.ResourceManager.GetObject("ErrorList"), Bitmap).Clone, Bitmap))
+                _OriginalImages.Add("Statistics", CType(CType(_DefaultImages.ResourceManager.GetObject("Statistics"), Bitmap).Clone, Bitmap))
                 ' Both caption spellings get their own clone, matching the two spellings accepted
                 ' in SetImageToPane.
-                _OriginalImages.Add("Resource Viewer", CType(CType(_DefaultImages.GetObject("ResourcesViewer"), Bitmap).Clone, Bitmap))
-                _OriginalImages.Add("Resources Viewer", CType(CType(_DefaultImages.GetObject("ResourcesViewer"), Bitmap).Clone, Bitmap))
+                _OriginalImages.Add("Resource Viewer", CType(CType(_DefaultImages.ResourceManager.GetObject("ResourcesViewer"), Bitmap).Clone, Bitmap))
+                _OriginalImages.Add("Resources Viewer", CType(CType(_DefaultImages.ResourceManager.GetObject("ResourcesViewer"), Bitmap).Clone, Bitmap))
                 ' Resource names differ from captions here: Output takes Build, Watch List takes
                 ' Watch, and Task Viewer takes Tasks.
-                _OriginalImages.Add("Output", CType(CType(_DefaultImages.GetObject("Build"), Bitmap).Clone, Bitmap))
-                _OriginalImages.Add("Search Results", CType(CType(_DefaultImages.GetObject("Find"), Bitmap).Clone, Bitmap))
-                _OriginalImages.Add("Watch List", CType(CType(_DefaultImages.GetObject("Watch"), Bitmap).Clone, Bitmap))
-                _OriginalImages.Add("Task Viewer", CType(CType(_DefaultImages.GetObject("Tasks"), Bitmap).Clone, Bitmap))
+                _OriginalImages.Add("Output", CType(CType(_DefaultImages.ResourceManager.GetObject("Build"), Bitmap).Clone, Bitmap))
+                _OriginalImages.Add("Search Results", CType(CType(_DefaultImages.ResourceManager.GetObject("Find"), Bitmap).Clone, Bitmap))
+                _OriginalImages.Add("Watch List", CType(CType(_DefaultImages.ResourceManager.GetObject("Watch"), Bitmap).Clone, Bitmap))
+                _OriginalImages.Add("Task Viewer", CType(CType(_DefaultImages.ResourceManager.GetObject("Tasks"), Bitmap).Clone, Bitmap))
                 ' Stored under the Dictionary type with the name DockControlImages.
                 ' RestoreDockAreas reads it back with the same pair, so both must change together.
                 CustomizablePropertyManager.AddPropertyValue(GetType(Dictionary(Of String, Bitmap)), "DockControlImages", _OriginalImages)
