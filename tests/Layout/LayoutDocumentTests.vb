@@ -2,13 +2,20 @@ Imports System.IO
 Imports Braretix.Gpl.Layout.Default.Documents
 Imports Braretix.Gpl.Model
 
-''' <summary>A configuration-assistant sheet (004) kept in a project that is saved and opened again.</summary>
+''' <summary>A configuration-assistant sheet (004) kept in a project that is saved and opened again, with its banner image.</summary>
 Public Class LayoutDocumentTests
 
     <Fact>
     Public Sub SavedProjectOpensWithItsLayoutDocument()
         Dim project As New Project()
-        project.Documents.Add(New DefaultLayoutDocument("New Configuration Assistant Sheet"))
+        Dim document As New DefaultLayoutDocument("New Configuration Assistant Sheet")
+        Using png As New MemoryStream()
+            Using picture As New Drawing.Bitmap(8, 4)
+                picture.Save(png, Drawing.Imaging.ImageFormat.Png)
+            End Using
+            document.LayoutTree.Banner.Image = Drawing.Image.FromStream(New MemoryStream(png.ToArray()))
+        End Using
+        project.Documents.Add(document)
 
         Using stream As New MemoryStream()
             ProjectStreamManager.Instance.SaveProject(stream, project, Compatibility.SerializationFormat.XmlZip, False)
@@ -18,6 +25,7 @@ Public Class LayoutDocumentTests
             Dim sheet = Assert.IsType(Of DefaultLayoutDocument)(Assert.Single(opened.Documents))
             Assert.Equal("New Configuration Assistant Sheet", sheet.Name)
             Assert.NotNull(sheet.LayoutTree.ExplorerBar)
+            Assert.Equal(New Drawing.Size(8, 4), sheet.LayoutTree.Banner.Image.Size)
         End Using
     End Sub
 
