@@ -165,6 +165,30 @@ Public Enum BackgroundOperation
     ''' </summary>
     <EnumItemAttribute(BackgroundOperation.ReloadData, "Reload")>
     ReloadData
+
+    ''' <summary>
+    ''' The Auto Size Time operation (the PID trend window's settings menu)
+    ''' </summary>
+    <EnumItemAttribute(BackgroundOperation.AutoSizeTime, "Auto Size Time", True, True)>
+    AutoSizeTime
+
+    ''' <summary>
+    ''' The Auto Scroll X operation
+    ''' </summary>
+    <EnumItemAttribute(BackgroundOperation.AutoScrollX, "Auto Scroll X", True)>
+    AutoScrollX
+
+    ''' <summary>
+    ''' The Show Maximum Value operation
+    ''' </summary>
+    <EnumItemAttribute(BackgroundOperation.ShowMaximumValue, "Show Maximum Value", True)>
+    ShowMaximumValue
+
+    ''' <summary>
+    ''' The Show Minimum Value operation
+    ''' </summary>
+    <EnumItemAttribute(BackgroundOperation.ShowMinimumValue, "Show Minimum Value", True)>
+    ShowMinimumValue
 End Enum
 
 End Namespace

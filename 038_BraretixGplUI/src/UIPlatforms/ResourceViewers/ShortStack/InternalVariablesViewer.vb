@@ -40,7 +40,7 @@ Public Class InternalVariablesViewer
 		BinaryConverter.PutBytes(index, request, 1)
 		request(6) = &H0
 
-		Dim response As Byte() = CType(Me.Application.DevicePlatform, ShortStackPlatform).SendPrivateTransferMessage(Braretix.Network.Data.Lon.ExplicitMessageType.QueryVariable, PrivateTransferService.ReadUDVValue, request)
+		Dim response As Byte() = CType(Me.Application.DevicePlatform, ShortStackPlatform).SendPrivateTransferMessage(Braretix.Network.Data.Lon.ExplicitMessageType.Read, PrivateTransferService.ReadWriteMemoryElement, request)
 		' With no response, 0 is returned and saved, which looks the same as a real zero.
 		If response IsNot Nothing Then
 			Return BinaryConverter.ToSingle(response, 7)

@@ -85,12 +85,12 @@ Namespace UIPlatforms.ResourceViewers.ShortStack
 
                     If (resource.ResourceFormat Is Nothing) Then
 
-                        Return resource.ReadValue(False)
+                        Return resource.Read(False)
                     Else
 
                         ' The raw value goes through CSng before formatting. A value that cannot
                         ' convert throws, and the catch below shows the message.
-                        Return resource.ResourceFormat.GetFormattedText(CSng(resource.ReadValue(False)), Application.ProjectManager.Project)
+                        Return resource.ResourceFormat.GetFormattedText(CSng(resource.Read(False)), Application.ProjectManager.Project)
                     End If
                 Catch ex As Exception
 
