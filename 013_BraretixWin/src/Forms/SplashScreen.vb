@@ -120,7 +120,7 @@ Public Class SplashScreen
     End Property
 
     Private Sub UpdateFormDisplay()
-
+        Try
         ' A zero window handle yields the screen DC. It is released with the same zero handle
         ' further down.
         Dim screenDC As IntPtr = API.GetDC(IntPtr.Zero)
@@ -128,7 +128,6 @@ Public Class SplashScreen
 
         Dim hBitmap As IntPtr = IntPtr.Zero
         Dim hOldBitmap As IntPtr = IntPtr.Zero
-        Try
             Dim bitmap As New Bitmap(BackgroundImage)
             ' A fully transparent background colour keeps the image's alpha channel in the GDI
             ' bitmap.
