@@ -1,0 +1,48 @@
+Imports System.Reflection
+Imports System.Windows.Forms
+Imports Braretix.Gpl.Model
+Imports Braretix.Gpl.UI
+Imports Braretix.Gpl.UI.Startup
+
+''' <summary>Windows of the GFX program (038) opened as the program opens them, in-process under Xvfb.</summary>
+Public Class GfxWindowsTests
+
+    <Fact>
+    Public Sub TheProgramsSplashScreenShowsItsImage()
+        Dim create = GetType(GplApplicationRuntimeManager).GetMethod("CreateSplashScreenForm", BindingFlags.Instance Or BindingFlags.NonPublic)
+        Using splash = CType(create.Invoke(GplApplicationRuntimeManager.Instance, Nothing), Form)
+            splash.Show()
+            Application.DoEvents()
+
+            Assert.True(splash.Visible)
+            Assert.Equal(splash.BackgroundImage.Size, splash.Size)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ThePropertiesPaneShowsAndEditsTheSelectedBlock()
+        Using main As New Forms.Main()
+            main.Show()
+            Application.DoEvents()
+            Dim app = CType(GetType(Forms.Main).GetField("m_MainUI", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(main), GplApplication)
+            app.CreateNewProject(False)
+            Dim block As New Shapes.Blocks.Hysteresis()
+            CType(app.ProjectManager.Project.Documents(0), DrawingDocument).Shapes.Add(block)
+            app.ProjectManager.ActivateDocument(app.ProjectManager.Project.Documents(0))
+            CType(app.ProjectManager.ActiveDocument, Documents.DrawingDocumentController).SelectedObjects = New Object() {block}
+            Application.DoEvents()
+
+            Dim grid = CType(app.PropertyEditor.Controls.Find("propertyGrid", True).OfType(Of VisualHint.SmartPropertyGrid.PropertyGrid)().Single().InternalGrid, PropertyGrid)
+            Dim root As GridItem = grid.SelectedGridItem
+            While root.Parent IsNot Nothing
+                root = root.Parent
+            End While
+            Dim nameItem = root.GridItems.Cast(Of GridItem)().SelectMany(Function(category) category.GridItems.Cast(Of GridItem)()).Single(Function(item) item.Label = "Name")
+            Assert.Equal(block.Name, nameItem.Value)
+
+            nameItem.PropertyDescriptor.SetValue(block, "Boiler")
+            Assert.Equal("Boiler", block.Name)
+        End Using
+    End Sub
+
+End Class
