@@ -65,10 +65,12 @@ Public Class IP2ChangeDetectionTests
         Assert.Null(Assert.Single(same.Results).Change)
 
         ' One value changed on the controller: a change, with its detail.
-        rest.Configurations(timer.Id)("references")(0)("body")("name") = "Other"
+        rest.Configurations(timer.Id)("references")(0)("body")("direction") = "Down"
         Dim changed = manager.RequestDetection()
         changed.WaitForCompletion()
-        Assert.NotEmpty(Assert.Single(changed.Results).Change.Details)
+        Dim detail = Assert.Single(Assert.Single(changed.Results).Change.Details)
+        Assert.Equal({"Up", "Down"}, {detail.ProjectValue, detail.DeviceValue})
+        Assert.Same(detail, Assert.Single(manager.DetectionResults).Change.Details.Single())
     End Sub
 
 End Class
