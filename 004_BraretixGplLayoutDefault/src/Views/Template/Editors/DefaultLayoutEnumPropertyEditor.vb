@@ -121,6 +121,7 @@ Namespace Views.Template.Editors
             If Me.ModelObject IsNot Nothing Then
                 'Setup the associated variable
                 Me.m_Variable = Me.LayoutTemplate.VariableManager.GetVariable(Me.ModelObject.VariableName.Value)
+                If Me.m_Variable IsNot Nothing Then AddHandler DirectCast(Me.m_Variable, IBindingSource).IsInSyncChanged, AddressOf OnVariableOutgoingBindingAreInSyncChanged
 
                 Try
                     ' Keeps OnModelPropertyChanged from reacting to changes this setup may
@@ -154,7 +155,7 @@ Namespace Views.Template.Editors
             Me.CommonHandler.OnBoundPropertyLoaded()
         End Sub
 
-        Protected Overrides Sub OnBoundPropertyValueChanged(sender As Object, e As PropertyValueChangedEventArgs)
+        Protected Overrides Sub OnBoundPropertyValueChanged(sender As Object, e As Braretix.Shared.Properties.PropertyValueChangedEventArgs)
             MyBase.OnBoundPropertyValueChanged(sender, e)
 
             ' A change raised from another thread is not passed to the common handler at all. It
@@ -195,16 +196,16 @@ Namespace Views.Template.Editors
             Me.ApplyModelReadOnly(Me.ModelObject.ReadOnly.Value)
         End Sub
 
-        Private Sub OnVariableOutgoingBindingAreInSyncChanged(sender As Object, e As BindingSourceEventArgs) Handles m_Variable.OutgoingBindingsAreInSyncChanged
+        Private Sub OnVariableOutgoingBindingAreInSyncChanged(sender As Object, e As BindingSourceEventArgs)
             Me.CommonHandler.OnVariableOutgoingBindingAreInSyncChanged(sender, e)
         End Sub
 
-        Private Sub OnModelPropertyChanged(sender As Object, e As PropertyValueChangedEventArgs) Handles m_ModelObject.PropertyChanged
+        Private Sub OnModelPropertyChanged(sender As Object, e As Braretix.Shared.Properties.PropertyValueChangedEventArgs) Handles m_ModelObject.PropertyChanged
             'When a model's property has been changed, apply it if necessary
             If Me.InvokeRequired Then
                 ' Runs this handler again on the UI thread and returns right away. The Apply*
                 ' calls below set control properties, which must happen on that thread.
-                Me.BeginInvoke(Sub(s As Object, e1 As Object) Me.OnModelPropertyChanged(s, DirectCast(e1, PropertyValueChangedEventArgs)), sender, e)
+                Me.BeginInvoke(Sub(s As Object, e1 As Object) Me.OnModelPropertyChanged(s, DirectCast(e1, Braretix.Shared.Properties.PropertyValueChangedEventArgs)), sender, e)
                 Return
             End If
 
@@ -274,9 +275,9 @@ Namespace Views.Template.Editors
 
             If [readOnly] Then
                 ' Read-only maps to display-only mode; otherwise the editor is in edit mode.
-                Me.DisplayMode = PropertyEditorDisplayMode.Display_Only
+                Me.DisplayMode = PropertyEditorDisplayMode.Readonly
             Else
-                Me.DisplayMode = PropertyEditorDisplayMode.Edit
+                Me.DisplayMode = PropertyEditorDisplayMode.Standard
             End If
         End Sub
 
