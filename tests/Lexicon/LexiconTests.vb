@@ -1,0 +1,39 @@
+Imports Braretix.Gpl.Conversion.Lexicon
+Imports Braretix.Gpl.Model
+Imports Braretix.Gpl.Model.Shapes.Blocks
+
+''' <summary>The lexicon engine: a workbook created from a project, filled in and used to translate it.</summary>
+Public Class LexiconTests
+
+    <Fact>
+    Public Sub WorkbookCreatedFromAProjectTranslatesIt()
+        Using folder As New TempFolder()
+            Dim gfx = Path.Combine(folder.Path, "Plant.gfx")
+            Dim book = Path.Combine(folder.Path, "Plant.xlsx")
+            Dim project As New Project() With {.Name = "Plant"}
+            Dim sheet As New DrawingDocument("AHU")
+            sheet.Shapes.Add(New OutgoingTag() With {.TagName = "Supply temperature"})
+            project.Documents.Add(sheet)
+            project.SaveToFile(gfx)
+
+            Dim creation As New LexiconManager(LexiconConversionTasks.CreateExcelFile, Files(gfx, gfx), New LexiconExcelFileInfo(book, 2))
+            creation.Run()
+            Dim workbook As New ClosedXML.Excel.XLWorkbook(book)
+            Dim row = workbook.Worksheet(1).RowsUsed().Single(Function(r) r.Cell(1).GetString() = "Block.Tag[""Supply temperature""].Name")
+            Assert.Equal("Supply temperature", row.Cell(2).GetString())
+            row.Cell(3).Value = "Température de soufflage"
+            workbook.Save()
+
+            Dim translated = Path.Combine(Directory.CreateDirectory(Path.Combine(folder.Path, "Out")).FullName, "Plant.gfx")
+            Dim translation As New LexiconManager(LexiconConversionTasks.TranslateGfxProject, Files(gfx, translated), New LexiconExcelFileInfo(book, 2))
+            translation.Run()
+            Dim tag = Project.FromFile(translated).GetShapesOfType(GetType(OutgoingTag)).Cast(Of OutgoingTag).Single()
+            Assert.Equal("Température de soufflage", tag.TagName)
+        End Using
+    End Sub
+
+    Private Shared Function Files(input As String, output As String) As Dictionary(Of String, Braretix.Gpl.Conversion.Lexicon.FileInfo)
+        Return New Dictionary(Of String, Braretix.Gpl.Conversion.Lexicon.FileInfo) From {{input, New FolderBasedOutputFileInfo(input, output)}}
+    End Function
+
+End Class
