@@ -11,7 +11,7 @@ Imports Braretix.Network.Data
 Public Class GfxModelStartTests
 
     Shared Sub New()
-        GetType(GplApplicationRuntimeManager).GetMethod("OnStartingApplication", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(GplApplicationRuntimeManager.Instance, Nothing)
+        GetType(GplApplicationRuntimeManager).GetMethod("RegisterModelParts", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(GplApplicationRuntimeManager.Instance, Nothing)
     End Sub
 
     <Fact>

@@ -406,18 +406,24 @@ Namespace Startup
         Protected Overrides Sub OnStartingApplication()
 
             InitializeDrfCatalogs()
-            ' The IP and IP2 platforms, and the project migrations, come from parts the model does not reference
-            Model.Platforms.PlatformManager.RegisterPlatform(GetType(Model.Platforms.IP.IPPlatform))
-            Model.Platforms.PlatformManager.RegisterPlatform(GetType(Model.Platforms.IP2.IP2Platform))
-            Project.RegisterProjectMigrationHandler(Me, GetType(ProjectMigration.Configuration.Bacnet.BacnetUnusedResourceCleanUpHandler))
-            Project.RegisterProjectMigrationHandler(Me, GetType(ProjectMigration.Configuration.ShortStack.ShortStackUnusedResourceCleanUpHandler))
-            Project.RegisterProjectMigrationHandler(Me, GetType(ProjectMigration.SmartVueSceneConfigurationResetHandler))
+            RegisterModelParts()
             ' register the LonWorks Starter
             PluginStartupManager.RegisterStarterType(GetType(GplLonPluginStarter))
             ' register the Bacnet starter
             PluginStartupManager.RegisterStarterType(GetType(GplBacnetPluginStarter))
             ' register the REST starter
             PluginStartupManager.RegisterStarterType(GetType(GplRestPluginStarter))
+        End Sub
+
+        ''' <summary>
+        ''' The IP and IP2 platforms, and the project migrations, come from parts the model does not reference.
+        ''' </summary>
+        Private Sub RegisterModelParts()
+            Model.Platforms.PlatformManager.RegisterPlatform(GetType(Model.Platforms.IP.IPPlatform))
+            Model.Platforms.PlatformManager.RegisterPlatform(GetType(Model.Platforms.IP2.IP2Platform))
+            Project.RegisterProjectMigrationHandler(Me, GetType(ProjectMigration.Configuration.Bacnet.BacnetUnusedResourceCleanUpHandler))
+            Project.RegisterProjectMigrationHandler(Me, GetType(ProjectMigration.Configuration.ShortStack.ShortStackUnusedResourceCleanUpHandler))
+            Project.RegisterProjectMigrationHandler(Me, GetType(ProjectMigration.SmartVueSceneConfigurationResetHandler))
         End Sub
 
         Protected Overrides Sub OnStoppingApplication()
