@@ -3,8 +3,7 @@ Imports Braretix.Gpl.Model.Configuration.IP
 Imports Braretix.Network.Data
 Imports Braretix.Network.Data.Rest.Requests
 Imports Braretix.Network.Data.Rest.Services
-Imports Braretix.Shared.ObjectRead
-Imports Braretix.Shared.ObjectWrite
+Imports Braretix.Shared.Properties
 
 ''' <summary>
 ''' Discovers the remote BACnet/IP devices seen by the IP controller, and reads their objects, as

@@ -25,6 +25,22 @@ Public Class IPDynamicUILcdGroupCustomizationHandler
         End Get
     End Property
 
+    ''' <summary>
+    ''' Only the group controls are customized; the property editors are left as they are.
+    ''' </summary>
+    Public Overrides ReadOnly Property CustomizesPropertyEditors As Boolean
+        Get
+            Return False
+        End Get
+    End Property
+
+    Public Overrides Function CanCustomizePropertyEditor(ByVal prop As ObjectProperty, ByVal editor As PropertyEditor) As Boolean
+        Return False
+    End Function
+
+    Public Overrides Sub CustomizePropertyEditor(ByVal prop As ObjectProperty, ByVal editor As PropertyEditor)
+    End Sub
+
     Public Overrides ReadOnly Property CustomizesGroupControl As Boolean
         Get
             Return True

@@ -11,13 +11,4 @@ Imports Braretix.Network.Win.ObjectTree
 Public Class IPObjectTreeDisplayer
     Inherits CommonObjectTreeDisplayer
 
-    ''' <summary>
-    ''' Lets the resource tree manager (and through it the platform extensions) prepare for the
-    ''' validation of the tree.
-    ''' </summary>
-    Protected Overrides Sub BeginValidateNodes()
-        MyBase.BeginValidateNodes()
-        TryCast(TreeManager, IPResourceConfigurationManager)?.OnTreeValidationBegin()
-    End Sub
-
 End Class

@@ -1505,7 +1505,8 @@ Public Class IPResourceConfigurationManager
 		End If
 	End Sub
 
-	Public Overridable Sub OnTreeValidationBegin()
+	Public Overrides Sub OnTreeValidationBegin()
+		MyBase.OnTreeValidationBegin()
 
 		For Each ext As IPUIPlatformExtension In Application.UIPlatform.GetPlatformExtensions().OfType(Of IPUIPlatformExtension)()
 			ext.OnResourceTreeValidationBegin(Me)

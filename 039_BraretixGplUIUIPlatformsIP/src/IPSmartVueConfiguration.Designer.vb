@@ -1,6 +1,6 @@
 <Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
 Partial Class IPSmartVueConfiguration
-    Inherits Braretix.Gpl.UI.ResourceConfiguration
+    Inherits Braretix.Gpl.UI.UIPlatforms.ResourceConfiguration
 
     'Form overrides dispose to clean up the component list.
     <System.Diagnostics.DebuggerNonUserCode()> _

@@ -16,7 +16,7 @@ Imports Braretix.Gpl.UI
 ''' to defaults, and propagation of register renames.
 ''' </summary>
 Public Class IPSmartVueConfiguration
-	Inherits Braretix.Gpl.UI.ResourceConfiguration
+	Inherits Braretix.Gpl.UI.UIPlatforms.ResourceConfiguration
 
 	Public Overrides Property Resource() As Model.Configuration.AdvancedConfigurableResource
 		Get

@@ -153,13 +153,13 @@ Public Class LcdAboutScreenPreview
 
     End Sub
 
-    Private Sub OnLineInserted(sender As Object, e As PowerListEventArgs(Of LcdScreenTextLineInfo))
+    Private Sub OnLineInserted(sender As Object, e As PowerListEventArgs(Of Braretix.Gpl.Model.Configuration.IP.LcdScreenTextLineInfo))
 
         UpdateLcdScreenPreview()
 
     End Sub
 
-    Private Sub OnLineRemoved(sender As Object, e As PowerListEventArgs(Of LcdScreenTextLineInfo))
+    Private Sub OnLineRemoved(sender As Object, e As PowerListEventArgs(Of Braretix.Gpl.Model.Configuration.IP.LcdScreenTextLineInfo))
 
         UpdateLcdScreenPreview()
 
