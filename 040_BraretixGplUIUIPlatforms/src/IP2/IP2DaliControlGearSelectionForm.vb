@@ -156,10 +156,10 @@ Public Class IP2DaliControlGearSelectionForm : Inherits GenericSelectionForm
             Return
         End If
         Select Case state
-            Case DiscoveryState.NotStarted
+            Case DiscoveryState.Idle
                 m_StartDiscoveryButtonTool.SharedProps.Enabled = True
                 ResetProgressIndicator()
-            Case DiscoveryState.Started
+            Case DiscoveryState.InProgress
                 ' The count label is hidden while discovery runs, and ResetProgressIndicator shows
                 ' it again.
                 LabelSelectionCount.Visible = False

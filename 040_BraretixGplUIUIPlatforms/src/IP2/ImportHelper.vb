@@ -211,7 +211,7 @@ Namespace IP2
             End If
 
             Select Case e.NewValue
-                Case WorkerState.Running
+                Case WorkerState.Working
                     ' The InBatchUpdate checks keep start and finish paired: repeated Running
                     ' states open only one batch.
                     If Not Application.UIPlatform.ResourcesTreeDisplayer.TreeManager.InBatchUpdate Then

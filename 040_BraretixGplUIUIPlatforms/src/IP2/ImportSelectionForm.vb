@@ -771,7 +771,7 @@ Namespace IP2
 
             ' Only completion matters here. Other work-item states leave progress and the icons
             ' unchanged.
-            If e.NewValue = WorkItemState.Completed Then
+            If e.NewValue = WorkItemState.Done Then
                 HandleWorkItemDone(e)
             End If
         End Sub
@@ -823,7 +823,7 @@ Namespace IP2
         ''' and that may be an empty list.
         ''' </summary>
         Protected Overridable Function CheckForOverwrite(objects As List(Of IObjectImportInfo)) As Boolean
-            If Not objects.Any(Of IObjectImportInfo)(Function(o) IsObjectInProject(o)) Then
+            If Not objects.Any(Function(o) IsObjectInProject(o)) Then
                 Return True
             ElseIf objects.Count = 1 Then
                 Dim i_oMsg As StringBuilder = New StringBuilder
