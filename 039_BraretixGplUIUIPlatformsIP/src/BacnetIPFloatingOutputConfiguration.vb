@@ -120,7 +120,7 @@ Public Class BacnetIPFloatingOutputConfiguration
     ' A Nothing result means no hardware output matches the new value, so no prompt is shown.
     Dim output As BacnetIPHardwareOutputResource = Me.Resource.GetHardwareOutputResource(CInt(e.NewValue))
     ' Only an output whose signal type is not None is in use elsewhere and needs confirmation.
-    If output IsNot Nothing AndAlso output.SignalType.Value <> BacnetIPOutputSignalType.None Then
+    If output IsNot Nothing AndAlso output.SignalType.Value <> BacnetIPOutputSignalType.Unassigned Then
       Dim configWindow As String = EnumTools.GetEnumMemberDescription(GetType(BacnetIPOutputSignalType), output.SignalType.Value)
       If MessageBox.Show($"The output '{output.Name}' is configured in '{configWindow}'.{Environment.NewLine}Do you still want to use it in the floating pair?", ApplicationInformation.ApplicationName, MessageBoxButtons.YesNo, MessageBoxIcon.Question) <> DialogResult.Yes Then
         ' Declining cancels the change, then notifies the property so listeners re-read the

@@ -94,7 +94,7 @@ Public Class BacnetIPHardwareOutputConfiguration
         If e.Property Is Me.Resource.SignalType Then
             ' The link exists only for PWM outputs; a later type change comes back here
             ' through the rebuild.
-            If Me.Resource.SignalType.Value = BacnetIPOutputSignalType.PWM Then
+            If Me.Resource.SignalType.Value = BacnetIPOutputSignalType.PulseWidthModulation Then
                 CreateFloatingResourceLink(CType(e.Editor, PropertyEditor))
             End If
         End If
@@ -119,7 +119,7 @@ Public Class BacnetIPHardwareOutputConfiguration
 
             ' Only AM and PWM outputs with hand-off-auto support get the HOA labels; all
             ' others keep Minimum and Maximum.
-            If {BacnetIPOutputSignalType.AM, BacnetIPOutputSignalType.PWM}.Contains(Me.Resource.SignalType.Value) AndAlso Me.Resource.SupportsHOA() Then
+            If {BacnetIPOutputSignalType.AM, BacnetIPOutputSignalType.PulseWidthModulation}.Contains(Me.Resource.SignalType.Value) AndAlso Me.Resource.SupportsHOA() Then
                 sDisplayName = "HOA OFF threshold:"
             End If
 
@@ -131,7 +131,7 @@ Public Class BacnetIPHardwareOutputConfiguration
         If editor IsNot Nothing Then
             Dim sDisplayName As String = "Maximum:"
 
-            If {BacnetIPOutputSignalType.AM, BacnetIPOutputSignalType.PWM}.Contains(Me.Resource.SignalType.Value) AndAlso Me.Resource.SupportsHOA() Then
+            If {BacnetIPOutputSignalType.AM, BacnetIPOutputSignalType.PulseWidthModulation}.Contains(Me.Resource.SignalType.Value) AndAlso Me.Resource.SupportsHOA() Then
                 sDisplayName = "HOA ON threshold:"
             End If
 

@@ -362,7 +362,7 @@ Public Class DynamicResourceViewGridBacnetRefreshHandler
         For Each wrapper As DynamicResourceWrapper In resourceWrappers
             If TypeOf wrapper.Resource Is Braretix.Gpl.Model.Configuration.IP.BacnetIPObjectResource Then
                 Dim r As BacnetIPObjectResource = CType(wrapper.Resource, BacnetIPObjectResource)
-                Dim objPropRef As New ObjectPropertyReference(r.GetObjectIdentifier(), PropertyIdentifier.PRESENT_VALUE)
+                Dim objPropRef As New ObjectPropertyReference(r.GetObjectIdentifier(), PropertyIdentifier.PresentValue)
                 wrapperDict.Add(objPropRef, wrapper)
             End If
         Next

@@ -58,7 +58,7 @@ Public Class IPDynamicUIAlarmVariablePickerCustomizationHandler
                 ' Recipients always get the notification class object type, independent of any
                 ' resource.
                 Case TypeOf prop.Owner Is BacnetIPEmailRecipient
-                    objType = ObjectType.OBJECT_NOTIFICATION_CLASS
+                    objType = ObjectType.NotificationClass
             End Select
 
             ' Insert the variable picker
