@@ -365,14 +365,14 @@ Public Class IPDisplayableLogicalTree
     Private Sub OnResourceAdded(sender As Object, e As ResourceEventArgs) Handles m_ResourceManager.ResourceAdded
         ' Only AdvancedConfigurableResource changes raised by the resource manager itself are
         ' handled. Only resource-reference nodes that point to the resource are refreshed.
-        If e.Context = ResourceEventContext.ResourceManager AndAlso TypeOf e.Resource Is AdvancedConfigurableResource Then
+        If e.Context = ResourceEventContext.ResourceCollection AndAlso TypeOf e.Resource Is AdvancedConfigurableResource Then
             Dim updateReferences As List(Of LogicalTreeObjectResource) = Linq.Enumerable.ToList(Linq.Enumerable.OfType(Of LogicalTreeObjectResource)(TreeResource.ResourceBindingHelper.FindNodesReferredByResource(e.Resource, Me.Tree)))
             Me.UpdateDisplayableTreeResourceObjects(updateReferences, e.Resource)
         End If
     End Sub
 
     Private Sub OnResourceRemoved(sender As Object, e As ResourceEventArgs) Handles m_ResourceManager.ResourceRemoved
-        If e.Context = ResourceEventContext.ResourceManager AndAlso TypeOf e.Resource Is AdvancedConfigurableResource Then
+        If e.Context = ResourceEventContext.ResourceCollection AndAlso TypeOf e.Resource Is AdvancedConfigurableResource Then
             Dim updateReferences As List(Of LogicalTreeObjectResource) = Linq.Enumerable.ToList(Linq.Enumerable.OfType(Of LogicalTreeObjectResource)(TreeResource.ResourceBindingHelper.FindNodesReferredByResource(e.Resource, Me.Tree)))
             ' Nodes that referred to the removed resource become unknown entries, but they
             ' stay in the tree.

@@ -12,7 +12,7 @@ Public MustInherit Class DisplayableObject
   Implements IImageAttributesProvider
 
   Private m_Parent As IDisplayableObject
-  Private m_Actions As PowerList(Of DisplayableObjectAction)
+  Private m_Actions As DisplayableObjectActionCollection
   Private m_DisplayableObjects As PowerList(Of IDisplayableObject)
 
   Private m_DisplayControlType As System.Type
@@ -68,7 +68,7 @@ Public MustInherit Class DisplayableObject
     End Set
   End Property
 
-  Public ReadOnly Property Actions As PowerList(Of DisplayableObjectAction) Implements IDisplayableObject.Actions
+  Public ReadOnly Property Actions As DisplayableObjectActionCollection Implements IDisplayableObject.Actions
     Get
       Return m_Actions
     End Get
@@ -101,7 +101,7 @@ Public MustInherit Class DisplayableObject
   Protected Sub New(ByVal parent As IDisplayableObject)
     m_Parent = parent
     m_DisplayableObjects = New PowerList(Of IDisplayableObject)
-    m_Actions = New PowerList(Of DisplayableObjectAction)
+    m_Actions = New DisplayableObjectActionCollection
 
     ' These handlers forward child list changes to the tree. Without them, added or removed
     ' children would not appear or disappear.

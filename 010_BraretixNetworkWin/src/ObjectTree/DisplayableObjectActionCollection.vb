@@ -26,8 +26,8 @@ Namespace ObjectTree
     ''' <param name="value">The value to insert into the [cref=PowerList].</param>
     ''' <returns>true if value can be inserted into the list; otherwise, false.</returns>
     Protected Overrides Function OnInserting(ByVal index As Integer, ByVal value As DisplayableObjectAction) As Boolean
-      ' Keys must be unique. A duplicate key throws rather than being silently skipped.
-      If Me.GetActionByKey(value.Key) IsNot Nothing Then
+      ' Keys must be unique (actions made without a key are not checked). A duplicate key throws rather than being silently skipped.
+      If value.Key IsNot Nothing AndAlso Me.GetActionByKey(value.Key) IsNot Nothing Then
         Throw New ArgumentException(String.Format("DisplayableObjectAction key '{0}' already exists.", value.Key))
       End If
 

@@ -38,6 +38,17 @@ Public MustInherit Class DisplayableObjectCollectionGroup(Of T)
   End Property
 
 
+  ''' <summary>
+  ''' When set, Add makes the new element with it instead of T's parameterless constructor.
+  ''' </summary>
+  Public Property ElementCreationCallback As Func(Of DisplayableObjectCollectionGroup(Of T), T)
+
+  Public ReadOnly Property ElementType As Type
+    Get
+      Return GetType(T)
+    End Get
+  End Property
+
   Public Sub New(ByVal parent As IDisplayableObject, ByVal displayName As String, ByVal collection As PowerList(Of T))
     MyBase.New(parent, displayName)
     m_Collection = collection
@@ -86,7 +97,12 @@ Public MustInherit Class DisplayableObjectCollectionGroup(Of T)
   Protected Overridable Sub OnAddCollectionElement(ByVal action As DisplayableObjectAction, ByVal obj As IDisplayableObject)
     ' T needs a public parameterless constructor, or Activator throws MissingMethodException. The
     ' new element gets its child node through the Inserted handler, not here.
-    Dim s As T = CType(Activator.CreateInstance(GetType(T)), T)
+    Dim s As T
+    If Me.ElementCreationCallback IsNot Nothing Then
+      s = Me.ElementCreationCallback.Invoke(Me)
+    Else
+      s = CType(Activator.CreateInstance(GetType(T)), T)
+    End If
     m_Collection.Add(s)
   End Sub
 

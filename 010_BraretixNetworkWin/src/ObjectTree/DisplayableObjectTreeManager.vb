@@ -53,7 +53,7 @@ Public MustInherit Class DisplayableObjectTreeManager
     End Get
   End Property
 
-  Public ReadOnly Property Actions() As PowerList(Of DisplayableObjectAction) Implements IDisplayableObject.Actions
+  Public ReadOnly Property Actions() As DisplayableObjectActionCollection Implements IDisplayableObject.Actions
     Get
       Return m_Actions
     End Get
@@ -107,6 +107,13 @@ Public MustInherit Class DisplayableObjectTreeManager
 
 #End Region
 
+#Region " Synchronization "
+  ''' <summary>
+  ''' The control displaying the tree; changes made on another thread are passed to it with BeginInvoke.
+  ''' </summary>
+  Public Property SynchronizationObject() As System.Windows.Forms.Control
+#End Region
+
 #Region " Persistent store "
   Public ReadOnly Property PersistentStateStore() As ObjectStateStore
     Get
@@ -133,6 +140,8 @@ Public MustInherit Class DisplayableObjectTreeManager
   Public Event RefreshSortRequested(ByVal sender As Object, ByVal e As EventArgs)
 
   Public Event ActionInvoking(ByVal sender As Object, ByVal e As ActionInvokingEventArgs)
+
+  Public Event ExpansionRequested(ByVal sender As Object, ByVal e As DisplayableObjectEventArgs)
 #End Region
 
 #End Region
@@ -257,6 +266,29 @@ Public MustInherit Class DisplayableObjectTreeManager
 
   Protected Overridable Sub OnSelectionRequested(ByVal e As SelectionRequestedEventArgs)
     RaiseEvent SelectionRequested(Me, e)
+  End Sub
+
+  ''' <summary>
+  ''' Asks the displayer to expand the node of the object.
+  ''' </summary>
+  Public Sub NotifyExpansionRequested(ByVal obj As IDisplayableObject)
+    RaiseEvent ExpansionRequested(Me, New DisplayableObjectEventArgs(obj))
+  End Sub
+
+  ''' <summary>
+  ''' Called by the displayer when an object is double-clicked.
+  ''' </summary>
+  Public Sub NotifyDefaultActionInvoking(ByVal obj As IDisplayableObject)
+    OnDefaultActionInvoking(New DisplayableObjectEventArgs(obj))
+  End Sub
+
+  Protected Overridable Sub OnDefaultActionInvoking(ByVal e As DisplayableObjectEventArgs)
+  End Sub
+
+  ''' <summary>
+  ''' Called by the displayer before it validates the nodes on OK.
+  ''' </summary>
+  Public Overridable Sub OnTreeValidationBegin()
   End Sub
 
 #Region " Batch Updates "
@@ -576,7 +608,7 @@ Public MustInherit Class DisplayableObjectTreeManager
 #Region " Private declarations "
 
   Private m_DisplayableObjects As New PowerList(Of IDisplayableObject)
-  Private m_Actions As New PowerList(Of DisplayableObjectAction)
+  Private m_Actions As New DisplayableObjectActionCollection
   Private m_AllowMultipleSelection As Boolean = True
   Private m_SelectedObjects As New List(Of IDisplayableObject)
 

@@ -35,6 +35,19 @@ Namespace ObjectTree
       End Set
     End Property
 
+    Private m_Image As Image
+    ''' <summary>
+    ''' An image set here replaces the one the element would show.
+    ''' </summary>
+    Public Shadows Property Image() As Image
+      Get
+        Return MyBase.Image
+      End Get
+      Set(ByVal value As Image)
+        m_Image = value
+      End Set
+    End Property
+
 #End Region
 
 #Region " Public methods "
@@ -61,6 +74,13 @@ Namespace ObjectTree
 #End Region
 
 #Region " Overrides "
+
+    Protected Overrides Function InternalGetImage() As Image
+      If m_Image IsNot Nothing Then
+        Return m_Image
+      End If
+      Return MyBase.InternalGetImage()
+    End Function
 
     Public Overloads Overrides Sub Validate()
       MyBase.Validate()

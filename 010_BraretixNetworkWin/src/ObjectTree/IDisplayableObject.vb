@@ -49,7 +49,7 @@ Namespace ObjectTree
         ''' <summary>
         ''' Gets the list of action that can be accomplished on this displayable object.
         ''' </summary>
-        ReadOnly Property Actions() As PowerList(Of DisplayableObjectAction)
+        ReadOnly Property Actions() As DisplayableObjectActionCollection
 
 
         ''' <summary>

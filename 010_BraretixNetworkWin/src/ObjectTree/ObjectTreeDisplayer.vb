@@ -355,6 +355,8 @@ Public Class ObjectTreeDisplayer
             RemoveHandler Me.TreeManager.BatchUpdateFinished, AddressOf OnTreeManagerBatchUpdateFinished
             RemoveHandler Me.TreeManager.RefreshTreeRequested, AddressOf OnTreeManagerRefreshTreeRequested
             RemoveHandler Me.TreeManager.RefreshSortRequested, AddressOf OnTreeManagerRefreshSortRequested
+            RemoveHandler Me.TreeManager.ExpansionRequested, AddressOf OnTreeManagerExpansionRequested
+            Me.TreeManager.SynchronizationObject = Nothing
         End If
 
         m_TreeManager = manager
@@ -378,6 +380,8 @@ Public Class ObjectTreeDisplayer
             AddHandler Me.TreeManager.BatchUpdateFinished, AddressOf OnTreeManagerBatchUpdateFinished
             AddHandler Me.TreeManager.RefreshTreeRequested, AddressOf OnTreeManagerRefreshTreeRequested
             AddHandler Me.TreeManager.RefreshSortRequested, AddressOf OnTreeManagerRefreshSortRequested
+            AddHandler Me.TreeManager.ExpansionRequested, AddressOf OnTreeManagerExpansionRequested
+            Me.TreeManager.SynchronizationObject = Me
         End If
 
         OnTreeManagerChanged()
@@ -583,6 +587,16 @@ Public Class ObjectTreeDisplayer
 #End Region
 
 #Region "-- Context menu --"
+
+    Private Sub utvObjects_DoubleClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles utvObjects.DoubleClick
+
+        ' The object under the mouse gets the tree manager's default action.
+        Dim node As UltraTreeNode = utvObjects.GetNodeFromPoint(utvObjects.PointToClient(Control.MousePosition))
+        If node IsNot Nothing AndAlso Me.TreeManager IsNot Nothing Then
+            Me.TreeManager.NotifyDefaultActionInvoking(DirectCast(node.Tag, IDisplayableObject))
+        End If
+
+    End Sub
 
     Private Sub utvObjects_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles utvObjects.MouseDown
 
@@ -1080,6 +1094,9 @@ Public Class ObjectTreeDisplayer
     ''' Called before the nodes are validated on OK.
     ''' </summary>
     Protected Overridable Sub BeginValidateNodes()
+        If Me.TreeManager IsNot Nothing Then
+            Me.TreeManager.OnTreeValidationBegin()
+        End If
     End Sub
 
     ''' <summary>
@@ -1227,6 +1244,13 @@ Public Class ObjectTreeDisplayer
         ' Reenable layout.
         LayoutLogic.ResumeLayout(Me)
 
+    End Sub
+
+    Private Sub OnTreeManagerExpansionRequested(ByVal sender As Object, ByVal e As DisplayableObjectEventArgs)
+        Dim node As UltraTreeNode = GetNodeFromObject(e.Object)
+        If node IsNot Nothing Then
+            node.Expanded = True
+        End If
     End Sub
 
     Private Sub OnTreeManagerBatchUpdateStarted(ByVal sender As Object, ByVal e As EventArgs)

@@ -4,7 +4,7 @@ Namespace Collections
     ''' The child node list of a tree node container; it knows its owner, the owning node and tree.
     ''' </summary>
     Public Interface ITreeNodeCollection(Of T As ITreeNode(Of T))
-        Inherits IList(Of T)
+        Inherits IList(Of T), ISortable(Of T)
 
         ReadOnly Property Owner As ITreeNodeContainer(Of T)
         ReadOnly Property OwningNode As ITreeNode(Of T)

@@ -24,6 +24,11 @@ Public Class TreeComponent(Of T As {ITreeNode(Of T), IObjectPropertyContainer})
 
     Public Event NodePropertyChanged(ByVal sender As Object, ByVal e As TreeNodePropertyChangedEventArgs(Of T))
 
+    ''' <summary>
+    ''' Raised before a node goes into one of the tree's child lists; a handler may cancel the add.
+    ''' </summary>
+    Public Event NodeAdding(ByVal sender As Object, ByVal e As AddingTreeNodeEventArgs(Of T))
+
     <ReadOnlyProperty(True)>
     Public Overridable ReadOnly Property ChildNodesProp As GenericProperty(Of TreeNodeComponentCollection(Of T))
         Get
@@ -79,6 +84,15 @@ Public Class TreeComponent(Of T As {ITreeNode(Of T), IObjectPropertyContainer})
     Protected Overridable Sub OnNodeRemoved(ByVal node As ITreeNode(Of T), ByVal container As ITreeNodeContainer(Of T))
         RaiseEvent NodeRemoved(Me, New TreeNodeEventArgs(Of T)(node, container))
     End Sub
+
+    ''' <summary>
+    ''' Called by TreeNodeComponentCollection before the node is inserted; False when a handler cancelled.
+    ''' </summary>
+    Public Function NotifyNodeAdding(ByVal node As ITreeNode(Of T), ByVal container As ITreeNodeContainer(Of T)) As Boolean
+        Dim e As New AddingTreeNodeEventArgs(Of T)(node, container)
+        RaiseEvent NodeAdding(Me, e)
+        Return Not e.Cancel
+    End Function
 
     ''' <summary>
     ''' Called by TreeNodeComponent with the node whose property changed.

@@ -88,6 +88,12 @@ Public Class TreeNodeComponentCollection(Of T As {Collections.ITreeNode(Of T), I
         End If
     End Sub
 
+    Protected Overrides Function OnInserting(index As Integer, node As T) As Boolean
+        If Not MyBase.OnInserting(index, node) Then Return False
+        Dim tree As TreeComponent(Of T) = TryCast(Me.OwningTree, TreeComponent(Of T))
+        Return tree Is Nothing OrElse tree.NotifyNodeAdding(node, m_Owner)
+    End Function
+
     Protected Overrides Sub OnInserted(index As Integer, node As T)
         Collections.TreeNodeChainingHelper(Of T).ChainTreeNode(node, Me)
         MyBase.OnInserted(index, node)

@@ -9,6 +9,10 @@ Public Enum LinkToMenuDisplayMode
     DisplayOnInput = 0
     DisplayOnOutput = 1
     AlwaysDisplay = 2
+    ''' <summary>
+    ''' On an input port of the top-level drawing only (not inside a composite block).
+    ''' </summary>
+    FirstLevelOnly = 3
 End Enum
 
 Public Delegate Sub LinkToMenuToolClickedCallback(ByVal sender As Object, ByVal e As LinkToMenuToolClickedEventArgs)

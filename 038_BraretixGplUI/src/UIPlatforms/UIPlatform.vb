@@ -1291,6 +1291,8 @@ Namespace UIPlatforms
                             Return TypeOf selectedPort Is IOutputPort And TypeOf selectedPort Is ExportedInputPort = False
                         End If
                     End If
+                Case LinkToMenuDisplayMode.FirstLevelOnly
+                    Return Not TypeOf Application.ProjectManager.ActiveDocument.Document Is CompositeBlock AndAlso TypeOf selectedPort Is IInputPort AndAlso Not TypeOf selectedPort Is ExportedOutputPort
                 Case Else
                     Return False
             End Select
