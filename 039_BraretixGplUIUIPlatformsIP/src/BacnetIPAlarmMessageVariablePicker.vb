@@ -60,7 +60,7 @@ Public Class BacnetIPAlarmMessageVariablePicker
         ' Clears and rebuilds, so calling this again does not duplicate items.
         If Items.Count <> 0 Then Items.Clear()
         Dim max As Integer = 0
-        Using g As Graphics = CreateGraphics()
+        Using g As System.Drawing.Graphics = CreateGraphics()
             Items.Add("Insert variable...")
             ' The width is the widest item text plus 10 pixels, so the closed box shows the
             ' longest description in full.

@@ -191,7 +191,7 @@ Public Class BacnetIPDisplayableRemoteDeviceTreeManager
       If SingleDeviceInstanceSelection < 0 OrElse e.DeviceInfo.InstanceNumber.Value = SingleDeviceInstanceSelection Then
         Logger.Debug($"Newly discovered remote device {e.DeviceInfo.Name.Value} added to the tree.")
 
-        m_RemoteDevicesRoot.Container.RemoteDevices.Value.Add(e.DeviceInfo)
+        DirectCast(m_RemoteDevicesRoot.Container, BacnetIPRemoteDeviceGroupInfo).RemoteDevices.Value.Add(e.DeviceInfo)
       End If
     End If
   End Sub
@@ -413,7 +413,7 @@ Public Class BacnetIPDisplayableRemoteDeviceTreeManager
     Try
       NotifyBatchUpdateStarted(EventArgs.Empty)
 
-      m_RemoteDevicesRoot.Container.RemoteDevices.Value.Clear()
+      DirectCast(m_RemoteDevicesRoot.Container, BacnetIPRemoteDeviceGroupInfo).RemoteDevices.Value.Clear()
     Finally
       ' The batch is closed only if it is still open, so the start and finish notifications stay
       ' paired.
@@ -453,7 +453,7 @@ Public Class BacnetIPDisplayableRemoteDeviceTreeManager
     If selectedRemdevs.Count > 0 Then
       Dim foundRemdev As BacnetIPDisplayableRemoteDevice, objectsToRead As New List(Of BacnetIPDisplayableRemoteDevice)
 
-      For Each info In selectedRemdevs
+      For Each info As BacnetIPRemoteDeviceInfo In selectedRemdevs
 
         foundRemdev = FindObject(Of BacnetIPDisplayableRemoteDevice)(Function(obj) obj.Container Is info)
         If foundRemdev IsNot Nothing Then

@@ -136,7 +136,7 @@ Public Class BacnetIPHardwareInputConfiguration
 
         groups.Add(New PropertyGroup("Signal", Me.Resource.SignalInterpretation))
 
-        groups.Add(New PropertyGroup("Trending", Me.Resource.GenerateTrendLog))
+        groups.Add(New PropertyGroup("Trending", Me.Resource.GenerateTrendLogProperty))
 
         Me.Builder.BuildUI(Me, groups)
     End Sub
@@ -157,11 +157,11 @@ Public Class BacnetIPHardwareInputConfiguration
 
         ' The Alarm group is only offered when an alarm object is already attached to the
         ' resource.
-        If Me.Resource.Alarm.Value IsNot Nothing Then
-            groups.Add(New PropertyGroup("Alarm", Me.Resource.Alarm))
+        If Me.Resource.AlarmProperty.Value IsNot Nothing Then
+            groups.Add(New PropertyGroup("Alarm", Me.Resource.AlarmProperty))
         End If
 
-        groups.Add(New PropertyGroup("Trending", Me.Resource.GenerateTrendLog))
+        groups.Add(New PropertyGroup("Trending", Me.Resource.GenerateTrendLogProperty))
 
         Me.Builder.BuildUI(Me, groups)
     End Sub
@@ -187,11 +187,11 @@ Public Class BacnetIPHardwareInputConfiguration
         groups.Add(New PropertyGroup("Options", Me.Resource.UseFilter))
         groups.Add(New PropertyGroup("Metadata", Me.Resource.Tags))
 
-        If Me.Resource.Alarm.Value IsNot Nothing Then
-            groups.Add(New PropertyGroup("Alarm", Me.Resource.Alarm))
+        If Me.Resource.AlarmProperty.Value IsNot Nothing Then
+            groups.Add(New PropertyGroup("Alarm", Me.Resource.AlarmProperty))
         End If
 
-        groups.Add(New PropertyGroup("Trending", Me.Resource.GenerateTrendLog))
+        groups.Add(New PropertyGroup("Trending", Me.Resource.GenerateTrendLogProperty))
 
         Me.Builder.BuildUI(Me, groups)
     End Sub
@@ -210,11 +210,11 @@ Public Class BacnetIPHardwareInputConfiguration
         groups.Add(New PropertyGroup("Electrical Fault Management", Me.Resource.CheckSignalFault, Me.Resource.SignalLowLimit, Me.Resource.SignalHighLimit))
         groups.Add(New PropertyGroup("Metadata", Me.Resource.Tags))
 
-        If Me.Resource.Alarm.Value IsNot Nothing Then
-            groups.Add(New PropertyGroup("Alarm", Me.Resource.Alarm))
+        If Me.Resource.AlarmProperty.Value IsNot Nothing Then
+            groups.Add(New PropertyGroup("Alarm", Me.Resource.AlarmProperty))
         End If
 
-        groups.Add(New PropertyGroup("Trending", Me.Resource.GenerateTrendLog))
+        groups.Add(New PropertyGroup("Trending", Me.Resource.GenerateTrendLogProperty))
 
         Me.Builder.BuildUI(Me, groups)
     End Sub
@@ -231,11 +231,11 @@ Public Class BacnetIPHardwareInputConfiguration
         groups.Add(New PropertyGroup("Configuration", Me.Resource.Minimum, Me.Resource.Maximum))
         groups.Add(New PropertyGroup("Metadata", Me.Resource.Tags))
 
-        If Me.Resource.Alarm.Value IsNot Nothing Then
-            groups.Add(New PropertyGroup("Alarm", Me.Resource.Alarm))
+        If Me.Resource.AlarmProperty.Value IsNot Nothing Then
+            groups.Add(New PropertyGroup("Alarm", Me.Resource.AlarmProperty))
         End If
 
-        groups.Add(New PropertyGroup("Trending", Me.Resource.GenerateTrendLog))
+        groups.Add(New PropertyGroup("Trending", Me.Resource.GenerateTrendLogProperty))
 
         Me.Builder.BuildUI(Me, groups)
     End Sub
@@ -256,11 +256,11 @@ Public Class BacnetIPHardwareInputConfiguration
         groups.Add(New PropertyGroup("Options", Me.Resource.UseFilter, Me.Resource.UseOverride))
         groups.Add(New PropertyGroup("Metadata", Me.Resource.Tags))
 
-        If Me.Resource.Alarm.Value IsNot Nothing Then
-            groups.Add(New PropertyGroup("Alarm", Me.Resource.Alarm))
+        If Me.Resource.AlarmProperty.Value IsNot Nothing Then
+            groups.Add(New PropertyGroup("Alarm", Me.Resource.AlarmProperty))
         End If
 
-        groups.Add(New PropertyGroup("Trending", Me.Resource.GenerateTrendLog))
+        groups.Add(New PropertyGroup("Trending", Me.Resource.GenerateTrendLogProperty))
 
         Me.Builder.BuildUI(Me, groups)
     End Sub
@@ -281,11 +281,11 @@ Public Class BacnetIPHardwareInputConfiguration
         groups.Add(New PropertyGroup("Electrical Fault Management", Me.Resource.CheckSignalFault, Me.Resource.SignalLowLimit, Me.Resource.SignalHighLimit))
         groups.Add(New PropertyGroup("Metadata", Me.Resource.Tags))
 
-        If Me.Resource.Alarm.Value IsNot Nothing Then
-            groups.Add(New PropertyGroup("Alarm", Me.Resource.Alarm))
+        If Me.Resource.AlarmProperty.Value IsNot Nothing Then
+            groups.Add(New PropertyGroup("Alarm", Me.Resource.AlarmProperty))
         End If
 
-        groups.Add(New PropertyGroup("Trending", Me.Resource.GenerateTrendLog))
+        groups.Add(New PropertyGroup("Trending", Me.Resource.GenerateTrendLogProperty))
 
         Me.Builder.BuildUI(Me, groups)
     End Sub
@@ -307,11 +307,11 @@ Public Class BacnetIPHardwareInputConfiguration
         groups.Add(New PropertyGroup("Options", Me.Resource.UseFilter, Me.Resource.UseOverride, Me.Resource.UseBezierInterpolation))
         groups.Add(New PropertyGroup("Metadata", Me.Resource.Tags))
 
-        If Me.Resource.Alarm.Value IsNot Nothing Then
-            groups.Add(New PropertyGroup("Alarm", Me.Resource.Alarm))
+        If Me.Resource.AlarmProperty.Value IsNot Nothing Then
+            groups.Add(New PropertyGroup("Alarm", Me.Resource.AlarmProperty))
         End If
 
-        groups.Add(New PropertyGroup("Trending", Me.Resource.GenerateTrendLog))
+        groups.Add(New PropertyGroup("Trending", Me.Resource.GenerateTrendLogProperty))
 
         Me.Builder.BuildUI(Me, groups)
     End Sub
@@ -389,7 +389,7 @@ Public Class BacnetIPHardwareInputConfiguration
                             editor.PropertyNameVisible = False
                         End Sub)
         editors.ForEach(Sub(editor)
-                            editor.UnitsDisplayMode = Braretix.Network.Win.UnitsDisplayMode.Short
+                            editor.UnitsDisplayMode = Braretix.Network.Win.UnitsDisplayMode.ShortName
                         End Sub)
         editors.ForEach(Sub(editor)
                             editor.RangeVisible = False
@@ -477,7 +477,7 @@ Public Class BacnetIPHardwareInputConfiguration
     Private Sub RefreshSignalXLabel()
         If m_SignalXLabel IsNot Nothing Then
             If m_SignalYLabel.Parent IsNot Nothing Then
-                LayoutLogic.SuspendLayout(m_SignalYLabel.Parent)
+                Braretix.Win.Controls.LayoutLogic.SuspendLayout(m_SignalYLabel.Parent)
             End If
 
             ' The signal range shown comes from the RangeAttribute on entry 0's X value. For
@@ -491,7 +491,7 @@ Public Class BacnetIPHardwareInputConfiguration
             End If
 
             If m_SignalYLabel.Parent IsNot Nothing Then
-                LayoutLogic.ResumeLayout(m_SignalYLabel.Parent)
+                Braretix.Win.Controls.LayoutLogic.ResumeLayout(m_SignalYLabel.Parent)
             End If
         End If
     End Sub
@@ -501,7 +501,7 @@ Public Class BacnetIPHardwareInputConfiguration
             Dim unit As String = String.Empty
             ' A missing unit or the customized unit leaves the output header with no unit
             ' text.
-            If Me.Resource.UnitFromObject IsNot Nothing AndAlso Me.Resource.UnitFromObject.Id <> EngineeringUnits.npu_Customized Then
+            If Me.Resource.UnitFromObject IsNot Nothing AndAlso Me.Resource.UnitFromObject.Id <> EngineeringUnits.Custom Then
                 unit = Me.Resource.UnitFromObject.ShortName
             End If
             m_SignalYLabel.Text = $"Output{Environment.NewLine}{unit}"

@@ -319,7 +319,7 @@ Public Class BacnetIPLookupTableConfiguration
                 If Me.LookupTableMode = BacnetIPLookupTableMode.NumericMode OrElse j = 0 Then
                     ' Add a numeric property editor
                     Dim li_Editor As NumericPropertyEditor = New NumericPropertyEditor
-                    li_Editor.UnitsDisplayMode = UnitsDisplayMode.ValuesOnly
+                    li_Editor.UnitsDisplayMode = UnitsDisplayMode.Hidden
                     li_Editor.PropertyNameVisible = False
                     li_Editor.RangeVisible = False
                     li_Editor.Margin = New Padding(3, 0, 3, 0)

@@ -126,10 +126,10 @@ Public Class BacnetIPNetworkValueGenerator
                     Select Case newIPPoint.Operation.Value
                         Case BacnetIPNetworkValueOperation.Write
                             newIPPoint.Operation.Value = BacnetIPNetworkValueOperation.Read
-                        Case BacnetIPNetworkValueOperation.WriteToDevice
-                            newIPPoint.Operation.Value = BacnetIPNetworkValueOperation.ReadFromDevice
-                        Case BacnetIPNetworkValueOperation.SetDeviceValue
-                            newIPPoint.Operation.Value = BacnetIPNetworkValueOperation.GetDeviceValue
+                        Case BacnetIPNetworkValueOperation.ToRemoteObject
+                            newIPPoint.Operation.Value = BacnetIPNetworkValueOperation.FromRemoteDevice
+                        Case BacnetIPNetworkValueOperation.WriteRemoteProperty
+                            newIPPoint.Operation.Value = BacnetIPNetworkValueOperation.ReadRemoteProperty
                     End Select
                 End If
 

@@ -233,7 +233,7 @@ Public Class DynamicResourceViewGrid
                 c.AutoDisplayWhenAdded = False
                 c.RefreshOnPropertyChange = False
 
-                CType(c, TextDataBoundGridColumn).DataBoundType = DataBoundQueryType.ObjectQuery
+                CType(c, TextDataBoundGridColumn).DataBoundType = DataBoundQueryType.UseResourceWrapper
                 ' For a property named PresentValue this gives "GetPropertyValue(PresentValue,
                 ' True)".
                 CType(c, TextDataBoundGridColumn).ObjectQuery = String.Format("GetPropertyValue({0}, True)", prop.Name)
@@ -247,7 +247,7 @@ Public Class DynamicResourceViewGrid
 
     Public Sub AddNetworkAccessColumn(name As String, headerText As String)
         Dim c As New TextDataBoundGridColumn(name, Me, String.Format("GetPropertyValue({0}, True)", name), headerText)
-        c.DataBoundType = DataBoundQueryType.ObjectQuery
+        c.DataBoundType = DataBoundQueryType.UseResourceWrapper
         c.AutoDisplayWhenAdded = False
         c.RefreshOnPropertyChange = False
         Me.ResourceGridColumns.Add(c)

@@ -146,7 +146,7 @@ Public Class BacnetIPDynamicResourceViewGridRefreshHandler
     Private Function GetPriorityDisplayText(ByVal value As CommandPriority) As String
         ' Every effective priority up to and including CommandPriority.Highest shows as the
         ' default label.
-        If value <= CommandPriority.Highest Then
+        If value <= CommandPriority.Invalid Then
             Return "0 - Default"
         Else
             ' GetField returns Nothing for a value with no named member, and the raw text of
@@ -186,7 +186,7 @@ Public Class BacnetIPDynamicResourceViewGridInternalVariableRefreshHandler
         Dim resourceValueSpecifications As New List(Of ResourceValueSpecification)
         For Each resourceWrapper In resourceWrappers
             If TypeOf resourceWrapper.Resource Is InternalVariableResource Then
-                resourceValueSpecifications.Add(New ResourceValueSpecification(resourceWrapper.Index, IPMemoryElement.VariableValue))
+                resourceValueSpecifications.Add(New ResourceValueSpecification(resourceWrapper.Index, IPMemoryElement.InternalVariable))
             End If
         Next
         Dim resourceValues = gfxService.ReadMultipleResourceValues(resourceValueSpecifications)
@@ -195,7 +195,7 @@ Public Class BacnetIPDynamicResourceViewGridInternalVariableRefreshHandler
             ' only the first gets the value.
             Dim resourceWrapper = DirectCast(resourceWrappers.FirstOrDefault(Function(item) item.Index = resourceValue.Specification.ResourceIndex), DynamicResourceWrapper)
             ' Only variable values are shown here, and any other returned element is ignored.
-            If resourceWrapper Is Nothing OrElse Not resourceValue.Specification.ValueType = IPMemoryElement.VariableValue Then
+            If resourceWrapper Is Nothing OrElse Not resourceValue.Specification.ValueType = IPMemoryElement.InternalVariable Then
                 Continue For
             End If
 
@@ -215,15 +215,15 @@ Public Class BacnetIPDynamicResourceViewGridNetworkValueRefreshHandler
             If TypeOf resourceWrapper.Resource Is BacnetIPNetworkValueResource Then
                 ' Two reads per network value, value and state. The loop below tells them
                 ' apart by ValueType.
-                resourceValueSpecifications.Add(New ResourceValueSpecification(resourceWrapper.Index, IPMemoryElement.CoreVariableValue))
-                resourceValueSpecifications.Add(New ResourceValueSpecification(resourceWrapper.Index, IPMemoryElement.NetworkValueState))
+                resourceValueSpecifications.Add(New ResourceValueSpecification(resourceWrapper.Index, IPMemoryElement.NetworkValue))
+                resourceValueSpecifications.Add(New ResourceValueSpecification(resourceWrapper.Index, IPMemoryElement.NetworkValueStatus))
             End If
         Next
         Dim resourceValues = gfxService.ReadMultipleResourceValues(resourceValueSpecifications)
         For Each resourceValue In resourceValues
             Dim resourceWrapper = DirectCast(resourceWrappers.FirstOrDefault(Function(item) item.Index = resourceValue.Specification.ResourceIndex), DynamicResourceWrapper)
             If resourceWrapper IsNot Nothing Then
-                If resourceValue.Specification.ValueType = IPMemoryElement.CoreVariableValue Then
+                If resourceValue.Specification.ValueType = IPMemoryElement.NetworkValue Then
                     ' "nan" in any letter case is shown as "null", the same text the BACnet
                     ' handler uses for a missing value.
                     resourceWrapper.AddPropertyValue("Value", If(resourceValue.Value.ToLower() = "nan", "null", resourceValue.Value))

@@ -52,8 +52,8 @@ Public Class IPDisplayableLogicalTreeObjectResource
         Dim deleteAction As DisplayableObjectAction = Actions.GetActionByKey("Delete")
         ' The base Delete action is removed and SupportsDelete is turned off, so only the
         ' reference can be removed from this entry. The entry has no children.
-        If Not deleteAction Is Nothing Then Actions.Remove(deleteAction)
-        SupportsDelete = False
+        If Not deleteAction Is Nothing Then Actions.Remove(deleteAction.Key)
+        SupportsRemove = False
         SupportsSubObjects = False
     End Sub
 

@@ -35,7 +35,7 @@ Public Class IPDynamicUIFormatLinkCustomizationHandler
                 ' Only the two-state interpretations get a format. Any other interpretation
                 ' keeps the plain editor.
                 Select Case input.SignalInterpretation.Value
-                    Case BacnetIPInputSignalInterpretation.InactiveActive, BacnetIPInputSignalInterpretation.ActiveInactive
+                    Case BacnetIPInputSignalInterpretation.Digital
                         Return True
                     Case Else
                         Return False

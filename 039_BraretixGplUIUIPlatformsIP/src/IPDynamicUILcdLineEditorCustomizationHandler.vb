@@ -44,7 +44,7 @@ Public Class IPDynamicUILcdLineEditorCustomizationHandler
             Dim BooleanEditor As BooleanPropertyEditor = DirectCast(editor, BooleanPropertyEditor)
             BooleanEditor.OnText = "B"
             ' The flag appears as the "B" toggle instead of a labelled check box.
-            BooleanEditor.DisplayMode = PropertyEditorDisplayMode.IconOnly
+            BooleanEditor.DisplayMode = PropertyEditorDisplayMode.Standard
             BooleanEditor.EditingStyle = BooleanEditingStyle.ComboBox
         End If
     End Sub

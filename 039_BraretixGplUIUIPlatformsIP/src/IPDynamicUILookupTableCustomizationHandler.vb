@@ -40,7 +40,7 @@ Public Class IPDynamicUILookupTableCustomizationHandler
         If Not ReferenceEquals(prop, resource.SignalInterpretation) Then Return False
 
         Select Case resource.SignalInterpretation.Value
-            Case BacnetIPInputSignalInterpretation.Voltage_LookupTable, BacnetIPInputSignalInterpretation.Resistance_LookupTable
+            Case BacnetIPInputSignalInterpretation.TransTable, BacnetIPInputSignalInterpretation.MultiLevel
                 Return True
         End Select
 
@@ -98,7 +98,7 @@ Public Class IPDynamicUILookupTableCustomizationHandler
 
             ' A resistance lookup table maps to state texts; a voltage lookup table maps to
             ' numeric values.
-            If resource.SignalInterpretation.Value = BacnetIPInputSignalInterpretation.Resistance_LookupTable Then
+            If resource.SignalInterpretation.Value = BacnetIPInputSignalInterpretation.MultiLevel Then
                 configuration.LookupTableMode = BacnetIPLookupTableMode.StateTextMode
             Else
                 configuration.LookupTableMode = BacnetIPLookupTableMode.NumericMode

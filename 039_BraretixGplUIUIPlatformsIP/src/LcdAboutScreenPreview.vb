@@ -122,19 +122,19 @@ Public Class LcdAboutScreenPreview
 
         ' Any other style value leaves the panes and image controls as they were.
         Select Case Me.Resource.AboutScreenStyle.Value
-            Case LcdScreenAboutPageDisplayStyle.ImageScreen
+            Case LcdScreenAboutPageDisplayStyle.ImageOnly
                 Me.SplitContainer1.Panel1Collapsed = False
                 Me.SplitContainer1.Panel2Collapsed = True
                 Me.pnlImageConfiguration.Visible = True
 
                 UpdateImagePreview()
-            Case LcdScreenAboutPageDisplayStyle.ScrollingTextScreen
+            Case LcdScreenAboutPageDisplayStyle.TextOnly
                 Me.SplitContainer1.Panel1Collapsed = True
                 Me.SplitContainer1.Panel2Collapsed = False
                 Me.pnlImageConfiguration.Visible = False
 
                 UpdateLcdScreenPreview()
-            Case LcdScreenAboutPageDisplayStyle.Both
+            Case LcdScreenAboutPageDisplayStyle.ImageAndText
                 Me.SplitContainer1.Panel1Collapsed = False
                 Me.SplitContainer1.Panel2Collapsed = False
                 Me.pnlImageConfiguration.Visible = True

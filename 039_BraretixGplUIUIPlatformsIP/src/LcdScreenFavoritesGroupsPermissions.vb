@@ -19,12 +19,12 @@ Public Class LcdScreenFavoritesGroupsPermissions
     ''' access is at most ReadOnly, guest boxes when it is at most NoAccess.
     ''' </summary>
     Private Sub LcdScreenFavoritesGroupPermissions_Load() Handles MyBase.Load
-        For Each favoritesGroup As LcdScreenFavoriteGroupInfo In Resource.FavoritesGroups.Value
+        For Each favoritesGroup As Braretix.Gpl.Model.Configuration.IP.LcdScreenFavoriteGroupInfo In Resource.FavoritesGroups.Value
             Dim row = dgvFavoritesGroupAccess.Rows.Add(favoritesGroup.Name.Value, _
-                                    favoritesGroup.ReadOnlyAccess.Value <= LcdUserAccessRight.ReadOnly, _
-                                    favoritesGroup.ReadWriteAccess.Value <= LcdUserAccessRight.ReadOnly, _
-                                    favoritesGroup.ReadOnlyAccess.Value <= LcdUserAccessRight.NoAccess, _
-                                    favoritesGroup.ReadWriteAccess.Value <= LcdUserAccessRight.NoAccess)
+                                    favoritesGroup.ReadOnlyAccess.Value <= LcdUserAccessRight.[Operator], _
+                                    favoritesGroup.ReadWriteAccess.Value <= LcdUserAccessRight.[Operator], _
+                                    favoritesGroup.ReadOnlyAccess.Value <= LcdUserAccessRight.Guest, _
+                                    favoritesGroup.ReadWriteAccess.Value <= LcdUserAccessRight.Guest)
             CType(dgvFavoritesGroupAccess.Rows(row).Cells("favoritesGroup"), DataGridViewTextBoxCell).ReadOnly = True
         Next
         If Resource.FavoritesGroups.Value.Count > 0 Then
@@ -85,10 +85,10 @@ Public Class LcdScreenFavoritesGroupsPermissions
                 ' Every row is written back on each change. Each checked user adds NoAccess and
                 ' each unchecked one adds ReadOnly, which gives the sum that Load compares
                 ' against.
-                Resource.FavoritesGroups.Value(rowIndex).ReadWriteAccess.Value = If(CBool(.Cells("operatorWrite").Value), LcdUserAccessRight.NoAccess, LcdUserAccessRight.ReadOnly) _
-                     + If(CBool(.Cells("guestWrite").Value), LcdUserAccessRight.NoAccess, LcdUserAccessRight.ReadOnly)
-                Resource.FavoritesGroups.Value(rowIndex).ReadOnlyAccess.Value = If(CBool(.Cells("operatorRead").Value), LcdUserAccessRight.NoAccess, LcdUserAccessRight.ReadOnly) _
-                     + If(CBool(.Cells("guestRead").Value), LcdUserAccessRight.NoAccess, LcdUserAccessRight.ReadOnly)
+                Resource.FavoritesGroups.Value(rowIndex).ReadWriteAccess.Value = If(CBool(.Cells("operatorWrite").Value), LcdUserAccessRight.Guest, LcdUserAccessRight.[Operator]) _
+                     + If(CBool(.Cells("guestWrite").Value), LcdUserAccessRight.Guest, LcdUserAccessRight.[Operator])
+                Resource.FavoritesGroups.Value(rowIndex).ReadOnlyAccess.Value = If(CBool(.Cells("operatorRead").Value), LcdUserAccessRight.Guest, LcdUserAccessRight.[Operator]) _
+                     + If(CBool(.Cells("guestRead").Value), LcdUserAccessRight.Guest, LcdUserAccessRight.[Operator])
             End With
         Next
     End Sub

@@ -14,6 +14,7 @@ Namespace Configuration.IP
         <Description("Floating")> Floating
         <Description("Toggle On/Off Impulse")> ToggleOnOffImpulse
         <Description("Not Available")> NotAvailable
+        <Description("AM")> AM
     End Enum
 
     ''' <summary>
