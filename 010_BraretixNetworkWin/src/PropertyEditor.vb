@@ -513,6 +513,11 @@ Public MustInherit Class PropertyEditor
     <Category("Braretix"), DefaultValue(GetType(PropertyEditorBindingSourceIndicatorPosition), "DoNotDisplay")> _
     Public Property BindingSourceIndicatorPosition As PropertyEditorBindingSourceIndicatorPosition
 
+    ''' <summary>
+    ''' Gets or sets the <see cref="IServiceProvider"/> supplied by the container of the editor.
+    ''' </summary>
+    <Browsable(False), DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)> _
+    Public Property ServiceProvider As IServiceProvider
 
     ''' <summary>
     ''' Gets the list of controls which will be added in the control result container an prepended by extra controls to repair a standard property.

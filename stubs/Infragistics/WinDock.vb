@@ -110,7 +110,21 @@ Namespace Infragistics.Win.UltraWinDock
         Public Property HasSelectedTabAppearance As Boolean = True
         Public Property HasHotTrackingCaptionAppearance As Boolean = True
         Public Property TabAreaAppearance As AppearanceBase = New Appearance()
+        ''' <summary>Puts every setting back to its default.</summary>
+        Public Sub Reset()
+            SettingsReset.Reset(Me)
+        End Sub
     End Class
+
+    Friend Module SettingsReset
+        ''' <summary>Copies every settable property of a new instance of the settings' type onto them.</summary>
+        Friend Sub Reset(settings As Object)
+            Dim defaults = Activator.CreateInstance(settings.GetType())
+            For Each p In settings.GetType().GetProperties()
+                If p.CanWrite AndAlso p.CanRead AndAlso p.GetIndexParameters().Length = 0 Then p.SetValue(settings, p.GetValue(defaults))
+            Next
+        End Sub
+    End Module
 
     Public Class GroupSettings
         Inherits PaneSettings
@@ -138,6 +152,10 @@ Namespace Infragistics.Win.UltraWinDock
         Public Property ListHeaderAppearance As AppearanceBase = New Appearance()
         Public Property HasListHeaderAppearance As Boolean = True
         Public Property HasSelectedItemAppearance As Boolean = True
+        ''' <summary>Puts every setting back to its default.</summary>
+        Public Sub Reset()
+            SettingsReset.Reset(Me)
+        End Sub
     End Class
 
     Public Class ControlPaneEventArgs

@@ -337,6 +337,10 @@ Namespace Infragistics.Win.UltraWinExplorerBar
             Return ItemFromPoint(point, False)
         End Function
 
+        Public Function ItemFromPoint(x As Integer, y As Integer) As UltraExplorerBarItem
+            Return ItemFromPoint(New Point(x, y), False)
+        End Function
+
         Public Function ItemFromPoint(point As Point, ignoreItemAreaClientRect As Boolean) As UltraExplorerBarItem
             Dim n = GetNodeAt(point)
             Return If(n Is Nothing, Nothing, TryCast(n.Tag, UltraExplorerBarItem))

@@ -41,6 +41,13 @@ Namespace Infragistics.Win.UltraWinTabs
         RightTop
         RightBottom
     End Enum
+    ''' <summary>The strip of tab headers of a tab control.</summary>
+    Public Class TabHeaderAreaUIElement
+        Inherits UIElement
+        Public Sub New(parent As UIElement)
+            MyBase.New(parent)
+        End Sub
+    End Class
     Public Class TabItemUIElement
         Inherits UIElement
         Public Sub New(parent As UIElement)
@@ -214,6 +221,13 @@ Namespace Infragistics.Win.UltraWinTabControl
         End Function
         Public Overloads Function Add() As UltraTab
             Return Add(Nothing, String.Empty)
+        End Function
+        ''' <summary>Inserts a tab with a new page at the index.</summary>
+        Public Overloads Function Insert(index As Integer) As UltraTab
+            Dim t As New UltraTab() With {.Text = String.Empty, .TabPage = New UltraTabPageControl()}
+            m_Control.Controls.Add(t.TabPage)
+            Insert(index, t)
+            Return t
         End Function
         Public Overloads Sub AddRange(tabs As UltraTab())
             MyBase.AddRange(tabs)
@@ -406,7 +420,9 @@ Namespace Infragistics.Win.UltraWinTabControl
         Public ReadOnly Property TabPageMargins As New Infragistics.Win.Misc.GroupBoxContentPadding()
         Public ReadOnly Property UIElement As UIElement
             Get
-                Return New UIElement() With {.Rect = ClientRectangle, .Control = Me}
+                Dim element As New UIElement() With {.Rect = ClientRectangle, .Control = Me}
+                If m_Strip.Visible Then element.ChildElements.Add(New Infragistics.Win.UltraWinTabs.TabHeaderAreaUIElement(element) With {.Rect = m_Strip.Bounds, .Control = Me})
+                Return element
             End Get
         End Property
     End Class

@@ -146,7 +146,7 @@ Namespace Infragistics.Win.UltraWinToolbars
 
 #Region "Settings and props"
     ''' <summary>The small or large appearance of a tool.</summary>
-    Public Class AppearancesHolder
+    Public Class ToolAppearances
         Public Property Appearance As AppearanceBase = New Appearance()
         Public Property AppearanceOnMenu As AppearanceBase = New Appearance()
         Public Property AppearanceOnToolbar As AppearanceBase = New Appearance()
@@ -161,8 +161,8 @@ Namespace Infragistics.Win.UltraWinToolbars
 
     ''' <summary>The images of a tool, shared or per instance.</summary>
     Public MustInherit Class ToolPropsBase
-        Public Property AppearancesSmall As New AppearancesHolder()
-        Public Property AppearancesLarge As New AppearancesHolder()
+        Public Property AppearancesSmall As New ToolAppearances()
+        Public Property AppearancesLarge As New ToolAppearances()
     End Class
 
     ''' <summary>What all instances of one tool (all tools of one key) share.</summary>
@@ -828,7 +828,7 @@ Namespace Infragistics.Win.UltraWinToolbars
         End Property
     End Class
 
-    Public Class UltraToolbarsCollection
+    Public Class ToolbarsCollection
         Inherits KeyedSubObjectsCollectionBase(Of UltraToolbar)
         Private ReadOnly m_Manager As UltraToolbarsManager
         Friend Sub New(manager As UltraToolbarsManager)
@@ -846,6 +846,35 @@ Namespace Infragistics.Win.UltraWinToolbars
         Protected Overrides Sub OnItemRemoved(item As UltraToolbar)
             m_Manager.Invalidate()
         End Sub
+        Public Shadows Function GetEnumerator() As ToolbarEnumerator
+            Return New ToolbarEnumerator(Me)
+        End Function
+
+        Public Class ToolbarEnumerator
+            Implements IEnumerator
+            Private ReadOnly m_Toolbars As ToolbarsCollection
+            Private m_Index As Integer = -1
+            Public Sub New(toolbars As ToolbarsCollection)
+                m_Toolbars = toolbars
+            End Sub
+            Public ReadOnly Property Current As UltraToolbar
+                Get
+                    Return m_Toolbars(m_Index)
+                End Get
+            End Property
+            Private ReadOnly Property Current1 As Object Implements IEnumerator.Current
+                Get
+                    Return Current
+                End Get
+            End Property
+            Public Function MoveNext() As Boolean Implements IEnumerator.MoveNext
+                m_Index += 1
+                Return m_Index < m_Toolbars.Count
+            End Function
+            Public Sub Reset() Implements IEnumerator.Reset
+                m_Index = -1
+            End Sub
+        End Class
     End Class
 
     ''' <summary>A group of tools in a ribbon tab.</summary>
@@ -1209,7 +1238,7 @@ Namespace Infragistics.Win.UltraWinToolbars
         Public Sub New()
             Tools = New ToolsCollection(Me)
             Tools.m_Manager = Me
-            Toolbars = New UltraToolbarsCollection(Me)
+            Toolbars = New ToolbarsCollection(Me)
             Ribbon = New Ribbon(Me)
         End Sub
 
@@ -1219,7 +1248,7 @@ Namespace Infragistics.Win.UltraWinToolbars
         End Sub
 
         Public ReadOnly Property Tools As ToolsCollection
-        Public ReadOnly Property Toolbars As UltraToolbarsCollection
+        Public ReadOnly Property Toolbars As ToolbarsCollection
         Public ReadOnly Property Ribbon As Ribbon
         Public ReadOnly Property OptionSets As New OptionSetCollection()
         Public Property Style As ToolbarStyle

@@ -719,6 +719,11 @@ Namespace Infragistics.Win.UltraWinTree
             End Select
             target.Insert(Math.Max(0, Math.Min(i, target.Count)), Me)
         End Sub
+        ''' <summary>Moves this node to the end of <paramref name="nodes"/>.</summary>
+        Public Sub Reposition(nodes As TreeNodesCollection)
+            DirectCast(Me, TreeNode).Remove()
+            nodes.Insert(nodes.Count, Me)
+        End Sub
         Public Sub Reposition(nodes As TreeNodesCollection, index As Integer)
             DirectCast(Me, TreeNode).Remove()
             nodes.Insert(Math.Max(0, Math.Min(index, nodes.Count)), Me)

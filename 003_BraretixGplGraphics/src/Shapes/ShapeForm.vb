@@ -9,6 +9,8 @@ Namespace Shapes
         BackwardFlag
         ForwardTag
         BackwardTag
+        Ellips
+        Triangle
     End Enum
 
 End Namespace

@@ -15,10 +15,13 @@ Namespace Properties
         ''' <summary>
         ''' The name of the PropertyGroups.
         ''' </summary>
-        Public ReadOnly Property Name() As String
+        Public Property Name() As String
             Get
                 Return m_Name
             End Get
+            Set(value As String)
+                m_Name = value
+            End Set
         End Property
 
         ''' <summary>

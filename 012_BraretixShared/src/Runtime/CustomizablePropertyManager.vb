@@ -72,6 +72,11 @@ Namespace Runtime
     ''' </summary>
     Private Shared _Types As Dictionary(Of String, Type) = New Dictionary(Of String, Type)
 
+    ''' <summary>
+    ''' Images handed out to many controls at once: DisposeImage leaves them alone.
+    ''' </summary>
+    Private Shared _Images As HashSet(Of System.Drawing.Image) = New HashSet(Of System.Drawing.Image)
+
     Public Shared ReadOnly Property Values As Dictionary(Of String, Object)
       Get
         Return _Values
@@ -240,7 +245,7 @@ Namespace Runtime
     ''' still hands out.
     ''' </summary>
     Public Shared Sub DisposeImage(ByVal image As System.Drawing.Image)
-      If image IsNot Nothing AndAlso Not _Values.ContainsValue(image) Then
+      If image IsNot Nothing AndAlso Not _Values.ContainsValue(image) AndAlso Not _Images.Contains(image) Then
         image.Dispose()
       End If
     End Sub
@@ -249,6 +254,24 @@ Namespace Runtime
       For Each image As System.Drawing.Image In images
         DisposeImage(image)
       Next
+    End Sub
+
+    ''' <summary>
+    ''' Registers an image shared by several controls, so that DisposeImage does not dispose it.
+    ''' </summary>
+    Public Shared Sub RegisterImage(ByVal image As System.Drawing.Image)
+      If image IsNot Nothing Then
+        _Images.Add(image)
+      End If
+    End Sub
+
+    ''' <summary>
+    ''' Forgets every customized value and registered image.
+    ''' </summary>
+    Public Shared Sub CleanUp()
+      _Values.Clear()
+      _Types.Clear()
+      _Images.Clear()
     End Sub
 
 #End Region

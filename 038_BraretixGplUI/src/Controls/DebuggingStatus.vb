@@ -47,6 +47,9 @@ Public Class DebuggingStatus
         Dim active As Boolean = Me.m_Application IsNot Nothing AndAlso Me.m_Application.DebugActive
         UpdateTextAndImage(active, If(active, Debugging, NotDebugging), If(active, DebuggingToolTip, NotDebuggingToolTip))
     End Sub
+    Public Sub UpdateImage()
+        UpdateStatus()
+    End Sub
     Private Delegate Sub UpdateTextAndImageDelegate(active As Boolean, title As String, toolTiptext As String)
     Private Sub UpdateTextAndImage(active As Boolean, title As String, toolTiptext As String)
         If Me.InvokeRequired Then
