@@ -304,6 +304,17 @@ Namespace Infragistics.Win.UltraWinExplorerBar
         Public Property UseAppStyling As Boolean
         Public Property NavigationPaneExpandedState As NavigationPaneExpandedState
         Public Property GroupSpacing As Integer
+        Private m_BorderStyle As UIElementBorderStyle
+        ''' <summary>The border: none, or a single line for every other style.</summary>
+        Public Shadows Property BorderStyle As UIElementBorderStyle
+            Get
+                Return m_BorderStyle
+            End Get
+            Set(value As UIElementBorderStyle)
+                m_BorderStyle = value
+                MyBase.BorderStyle = If(value = UIElementBorderStyle.None, System.Windows.Forms.BorderStyle.None, System.Windows.Forms.BorderStyle.FixedSingle)
+            End Set
+        End Property
 
         Public Event ActiveItemChanged As ItemEventHandler
         Public Event ItemClick As ItemEventHandler

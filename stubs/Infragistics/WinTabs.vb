@@ -240,6 +240,9 @@ Namespace Infragistics.Win.UltraWinTabControl
             If item.TabPage IsNot Nothing Then m_Control.Controls.Remove(item.TabPage)
             m_Control.TabsChanged()
         End Sub
+        Public Shadows Function GetEnumerator() As TabEnumerator
+            Return New TabEnumerator(Me)
+        End Function
 
         Public Class TabEnumerator
             Implements IEnumerator
