@@ -23,6 +23,20 @@ Namespace UIPlatforms.IP.SmartSense.Default
       MyBase.New(dynamicUIControl)
     End Sub
 
+    ' Only the group control is customized: property editors are left as they are.
+    Public Overrides ReadOnly Property CustomizesPropertyEditors() As Boolean
+      Get
+        Return False
+      End Get
+    End Property
+
+    Public Overrides Function CanCustomizePropertyEditor(ByVal prop As ObjectProperty, ByVal editor As Braretix.Network.Win.PropertyEditor) As Boolean
+      Return False
+    End Function
+
+    Public Overrides Sub CustomizePropertyEditor(ByVal prop As ObjectProperty, ByVal editor As Braretix.Network.Win.PropertyEditor)
+    End Sub
+
     Public Overrides Function CanCustomizeGroupControl(ByVal group As PropertyGroup, ByVal filteredProps As List(Of ObjectProperty), ByVal container As Control) As Boolean
       ' The owner is read from the first property, so an empty group cannot be customized.
       If group.Properties.Count = 0 Then

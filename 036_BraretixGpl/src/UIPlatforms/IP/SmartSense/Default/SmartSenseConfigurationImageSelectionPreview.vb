@@ -111,7 +111,7 @@ Namespace UIPlatforms.IP.SmartSense.Default
       upbLogo.Image = bmp
     End Sub
 
-    Private Sub OnCustomImageHolderPropertyChanged(ByVal sender As Object, ByVal e As PropertyValueChangedEventArgs)
+    Private Sub OnCustomImageHolderPropertyChanged(ByVal sender As Object, ByVal e As Braretix.Shared.Properties.PropertyValueChangedEventArgs)
       Select Case True
         ' Only these two properties matter. Toggling management shows or hides the control, and an
         ' index change redraws the preview.

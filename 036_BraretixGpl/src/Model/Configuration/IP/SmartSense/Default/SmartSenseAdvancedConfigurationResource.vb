@@ -19,7 +19,7 @@ Namespace Model.Configuration.IP.SmartSense.Default
   ''' </summary>
   <Serializable()> _
   <Description("Configuration")> _
-  <DefaultResourceMode(ResourceMode.IP Or ResourceMode.Peer Or ResourceMode.Zigbee)> _
+  <DefaultResourceMode(ResourceMode.IP)> _
   <ResourceConfigurationInfo("SmartSenseAdvancedConfiguration")> _
   <ResourceBlockInfo(GetType(SmartSenseModule))> _
   Public Class SmartSenseAdvancedConfigurationResource

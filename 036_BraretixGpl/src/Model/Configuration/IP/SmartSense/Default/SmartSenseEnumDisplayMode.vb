@@ -28,5 +28,8 @@ Namespace Model.Configuration.IP.SmartSense.Default
 
 		<Description("Above Image")>
 		AboveImage = 1
+
+		<Description("Left of Image")>
+		Left = 2
 	End Enum
 End Namespace

@@ -36,7 +36,7 @@ Namespace Model.Configuration.IP.SmartSense.Default
         <Category("Format")>
         <DisplayName("Decimals")>
         <DefaultValue(0)>
-        <ValueRepresentation(ValueRepresentation.Nonpersistent)>
+        <ValueRepresentation(ValueRepresentation.None)>
         <Operational(False, PropertyOperationState.Configuration)>
         Public ReadOnly Property Precision() As GenericProperty(Of Integer)
             Get

@@ -25,7 +25,7 @@ Namespace Model.Configuration.IP.SmartSense.Default
   ''' </summary>
   ''' <remarks>Not localized</remarks>
   <Serializable(), DescriptionAttribute("Configuration"), SmartSenseDefaultConfigurationResource(True)> _
-  <DefaultResourceMode(ResourceMode.Offline Or ResourceMode.Simulation Or ResourceMode.Standalone Or ResourceMode.Test)> _
+  <DefaultResourceMode(ResourceMode.Standalone)> _
   <ResourceConfigurationInfo("SmartSenseSimpleConfiguration")> _
   <ResourceBlockInfo(GetType(Shapes.Blocks.IP.SmartSense.SmartSenseModule))> _
   <ObjectXmlWriter(GetType(SmartSenseConfigurationResourceXmlWriter))> _
@@ -287,7 +287,7 @@ Namespace Model.Configuration.IP.SmartSense.Default
     ''' The default is SmartSenseLimitMode.Auto.
     ''' </summary>
     <Category("Temperature")> _
-    <DefaultValue(SmartSenseLimitMode.Auto)> _
+    <DefaultValue(SmartSenseLimitMode.Absolute)> _
     <DisplayNameAttribute("Setpoint mode")> _
     Public Overridable ReadOnly Property TemperatureSetpointLimitMode() As GenericProperty(Of SmartSenseLimitMode)
       Get
@@ -412,7 +412,7 @@ Namespace Model.Configuration.IP.SmartSense.Default
     <Category("Fan")> _
     <DisplayNameAttribute("Fan speed")> _
     <MergeInParentAttribute(True)> _
-    <Operational()> _
+    <Operational(True)> _
     <Browsable(False)> _
     Public ReadOnly Property FanSpeedLevelValue() As GenericProperty(Of SmartSenseEntityValueHolder)
       Get
@@ -423,7 +423,7 @@ Namespace Model.Configuration.IP.SmartSense.Default
     <Category("Fan")> _
     <DisplayNameAttribute("Fan speed feedback")> _
     <MergeInParentAttribute(True)> _
-    <Operational()> _
+    <Operational(True)> _
     <Browsable(False)> _
     Public ReadOnly Property FanSpeedLevelFeedbackValue() As GenericProperty(Of SmartSenseEntityValueHolder)
       Get
@@ -481,7 +481,7 @@ Namespace Model.Configuration.IP.SmartSense.Default
     <Category("HVAC")> _
     <DisplayNameAttribute("HVAC mode")> _
     <MergeInParentAttribute(True)> _
-    <Operational()> _
+    <Operational(True)> _
     <Browsable(False)> _
     Public ReadOnly Property HvacModeValue() As GenericProperty(Of SmartSenseEntityValueHolder)
       Get

@@ -227,7 +227,7 @@ Namespace SmartSense.Layout.Model.Default.Simple
 		''' The mode of the fan.
 		''' </summary>
 		<XmlRepresentation(XmlRepresentation.Attribute)>
-		<System.ComponentModel.DefaultValue(Braretix.Gpl.Model.Configuration.IP.SmartSense.SmartSenseFanSpeedMode.Automatic)>
+		<System.ComponentModel.DefaultValue(Braretix.Gpl.Model.Configuration.IP.SmartSense.SmartSenseFanSpeedMode.Level)>
 		<ValueRepresentation(ValueRepresentation.String)>
 		Public ReadOnly Property Mode As GenericProperty(Of Gpl.Model.Configuration.IP.SmartSense.SmartSenseFanSpeedMode)
 			Get

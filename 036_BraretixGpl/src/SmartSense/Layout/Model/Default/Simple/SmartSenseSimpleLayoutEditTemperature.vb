@@ -134,7 +134,7 @@ Namespace SmartSense.Layout.Model.Default.Simple
 		''' <summary>
 		''' SetpointLimitMode.
 		''' </summary>
-		<XmlRepresentation(XmlRepresentation.Element), DefaultValue(SmartSenseLimitMode.None), XmlElementPath("Setpoint"), XmlElementName("Mode"), ValueRepresentation(ValueRepresentation.Element)>
+		<XmlRepresentation(XmlRepresentation.Element), DefaultValue(SmartSenseLimitMode.Absolute), XmlElementPath("Setpoint"), XmlElementName("Mode"), ValueRepresentation(ValueRepresentation.Element)>
 		Public ReadOnly Property SetpointLimitMode As GenericProperty(Of SmartSenseLimitMode)
 			Get
 				Return DirectCast(Properties("SetpointLimitMode"), GenericProperty(Of SmartSenseLimitMode))

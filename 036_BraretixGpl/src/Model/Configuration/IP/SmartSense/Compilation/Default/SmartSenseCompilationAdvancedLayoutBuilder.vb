@@ -63,7 +63,7 @@ Namespace Model.Configuration.IP.SmartSense.Compilation.Default
             Next
         End Sub
 
-        Public Function BuildViews() As List(Of SmartSenseLayoutComponent) Implements ISmartSenseCompilationLayoutBuilder.BuildViews
+        Public Function BuildViews() As List(Of SmartSenseLayoutComponent)
             ' The list always holds exactly one root, the screen.
             Dim allRootComponents As New List(Of SmartSenseLayoutComponent)
 
@@ -76,7 +76,7 @@ Namespace Model.Configuration.IP.SmartSense.Compilation.Default
 
 #Region "Screen"
 
-        Public Function BuildScreen() As SmartSenseLayoutComponent Implements ISmartSenseCompilationLayoutBuilder.BuildScreen
+        Public Function BuildScreen() As SmartSenseLayoutComponent
             Dim screen As SmartSenseLayoutView = ComponentManager.CreateComponent(Of SmartSenseLayoutView)
 
             'We want to always have 1 child in the screen for the header and 1 for the body.
@@ -102,13 +102,13 @@ Namespace Model.Configuration.IP.SmartSense.Compilation.Default
             Return screen
         End Function
 
-        Public Function BuildScreenHeader() As SmartSenseLayoutComponent Implements ISmartSenseCompilationLayoutBuilder.BuildScreenHeader
+        Public Function BuildScreenHeader() As SmartSenseLayoutComponent
             Dim header As SmartSenseLayoutStackContainer = ComponentManager.CreateComponent(Of SmartSenseLayoutStackContainer)
             header.Orientation.Value = SmartSenseLayoutStackContainerOrientation.Horizontal
             Return header
         End Function
 
-        Public Function BuildScreenBody() As SmartSenseLayoutComponent Implements ISmartSenseCompilationLayoutBuilder.BuildScreenBody
+        Public Function BuildScreenBody() As SmartSenseLayoutComponent
             Dim body As SmartSenseLayoutPageViewer = ComponentManager.CreateComponent(Of SmartSenseLayoutPageViewer)
             ' The outer viewer uses NavigationMode None, while the main page body uses
             ' FlatNavigation. Only the inner viewer is set up for moving between pages.
@@ -129,7 +129,7 @@ Namespace Model.Configuration.IP.SmartSense.Compilation.Default
             Return body
         End Function
 
-        Public Function BuildMainPage() As SmartSenseLayoutComponent Implements ISmartSenseCompilationLayoutBuilder.BuildMainPage
+        Public Function BuildMainPage() As SmartSenseLayoutComponent
             Dim mainPage As SmartSenseLayoutPage = ComponentManager.CreateComponent(Of SmartSenseLayoutPage)
             mainPage.Name.Value = "main"
 
@@ -158,13 +158,13 @@ Namespace Model.Configuration.IP.SmartSense.Compilation.Default
             Return mainPage
         End Function
 
-        Public Function BuildMainPageHeader() As SmartSenseLayoutComponent Implements ISmartSenseCompilationLayoutBuilder.BuildMainPageHeader
+        Public Function BuildMainPageHeader() As SmartSenseLayoutComponent
             Dim header As SmartSenseLayoutStackContainer = ComponentManager.CreateComponent(Of SmartSenseLayoutStackContainer)
             header.Orientation.Value = SmartSenseLayoutStackContainerOrientation.Horizontal
             Return header
         End Function
 
-        Public Function BuildMainPageBody() As SmartSenseLayoutComponent Implements ISmartSenseCompilationLayoutBuilder.BuildMainPageBody
+        Public Function BuildMainPageBody() As SmartSenseLayoutComponent
             Dim body As SmartSenseLayoutPageViewer = ComponentManager.CreateComponent(Of SmartSenseLayoutPageViewer)
             body.NavigationMode.Value = SmartSenseLayoutPageViewerNavigationMode.FlatNavigation
 
@@ -184,7 +184,7 @@ Namespace Model.Configuration.IP.SmartSense.Compilation.Default
             Return body
         End Function
 
-        Public Function BuildMainPageFooter() As SmartSenseLayoutComponent Implements ISmartSenseCompilationLayoutBuilder.BuildMainPageFooter
+        Public Function BuildMainPageFooter() As SmartSenseLayoutComponent
             Dim footer As SmartSenseLayoutStackContainer = ComponentManager.CreateComponent(Of SmartSenseLayoutStackContainer)
             footer.Orientation.Value = SmartSenseLayoutStackContainerOrientation.Horizontal
 
@@ -203,7 +203,7 @@ Namespace Model.Configuration.IP.SmartSense.Compilation.Default
             Return footer
         End Function
 
-        Public Function BuildMainPageBodyRollingPages() As List(Of SmartSenseLayoutPage) Implements ISmartSenseCompilationLayoutBuilder.BuildMainPageBodyRollingPages
+        Public Function BuildMainPageBodyRollingPages() As List(Of SmartSenseLayoutPage)
             Dim rollingPages As New List(Of SmartSenseLayoutPage)
             ' Pages follow the order of DisplayComponents. Components that yield no page are
             ' skipped without leaving a gap. An empty list returns an empty list.
@@ -216,7 +216,7 @@ Namespace Model.Configuration.IP.SmartSense.Compilation.Default
             Return rollingPages
         End Function
 
-        Public Function BuildMainPageBodyRollingPage(displayComponent As SmartSenseAdvancedComponent) As SmartSenseLayoutPage Implements ISmartSenseCompilationLayoutBuilder.BuildMainPageBodyRollingPage
+        Public Function BuildMainPageBodyRollingPage(displayComponent As SmartSenseAdvancedComponent) As SmartSenseLayoutPage
             Dim rollingPage As SmartSenseLayoutPage = ComponentManager.CreateComponent(Of SmartSenseLayoutPage)
             Dim componentControl As SmartSenseLayoutControl = Nothing
 
@@ -254,7 +254,7 @@ Namespace Model.Configuration.IP.SmartSense.Compilation.Default
         End Function
 
         Public Function BuildMainPageBodyTemperatureViewer(temperatureComponent As SmartSenseSpaceTempDisplayComponent) _
-                                      As SmartSenseLayoutControl Implements ISmartSenseCompilationLayoutBuilder.BuildMainPageBodyTemperatureViewer
+                                      As SmartSenseLayoutControl
             Dim tempViewer As SmartSenseGenericNumericViewer = ComponentManager.CreateComponent(Of SmartSenseGenericNumericViewer)
             tempViewer.Alignment.Value = SmartSenseLayoutComponentAlignment.CenterCenter
             tempViewer.Name.Value = temperatureComponent.Name.Value
@@ -280,7 +280,7 @@ Namespace Model.Configuration.IP.SmartSense.Compilation.Default
         End Function
 
         Public Function BuildMainPageBodyRelativeHumidityViewer(relativeHumidityComponent As SmartSenseRelativeHumidityDisplayComponent) _
-                                      As SmartSenseLayoutControl Implements ISmartSenseCompilationLayoutBuilder.BuildMainPageBodyRelativeHumidityViewer
+                                      As SmartSenseLayoutControl
             Dim relativeHumidityViewer As SmartSenseGenericNumericViewer = ComponentManager.CreateComponent(Of SmartSenseGenericNumericViewer)
             relativeHumidityViewer.Alignment.Value = SmartSenseLayoutComponentAlignment.CenterCenter
             relativeHumidityViewer.Name.Value = relativeHumidityComponent.Name.Value
@@ -304,7 +304,7 @@ Namespace Model.Configuration.IP.SmartSense.Compilation.Default
         End Function
 
         Public Function BuildMainPageBodyCO2LevelViewer(co2LevelComponent As SmartSenseCO2LevelDisplayComponent) _
-                                      As SmartSenseLayoutControl Implements ISmartSenseCompilationLayoutBuilder.BuildMainPageBodyCO2LevelViewer
+                                      As SmartSenseLayoutControl
             Dim co2LevelViewer As SmartSenseGenericNumericViewer = ComponentManager.CreateComponent(Of SmartSenseGenericNumericViewer)
             co2LevelViewer.Alignment.Value = SmartSenseLayoutComponentAlignment.CenterCenter
             co2LevelViewer.Name.Value = co2LevelComponent.Name.Value
@@ -327,7 +327,7 @@ Namespace Model.Configuration.IP.SmartSense.Compilation.Default
         End Function
 
         Public Function BuildMainPageBodyEnumerationViewer(enumerationComponent As SmartSenseEnumDisplayComponent) _
-                                      As SmartSenseLayoutControl Implements ISmartSenseCompilationLayoutBuilder.BuildMainPageBodyEnumerationViewer
+                                      As SmartSenseLayoutControl
             Dim enumerationViewer As SmartSenseGenericEnumerationViewer = ComponentManager.CreateComponent(Of SmartSenseGenericEnumerationViewer)
             enumerationViewer.Alignment.Value = SmartSenseLayoutComponentAlignment.CenterCenter
             enumerationViewer.Name.Value = enumerationComponent.Name.Value
@@ -339,7 +339,7 @@ Namespace Model.Configuration.IP.SmartSense.Compilation.Default
             Return enumerationViewer
         End Function
 
-        Public Function BuildMainPageBodyEditionPages() As List(Of SmartSenseLayoutPage) Implements ISmartSenseCompilationLayoutBuilder.BuildMainPageBodyEditionPages
+        Public Function BuildMainPageBodyEditionPages() As List(Of SmartSenseLayoutPage)
             Dim editionPages As New List(Of SmartSenseLayoutPage)
             ' This follows the same order-preserving, skip-on-Nothing rule as the rolling pages.
             ' An empty EditComponents list adds no edit pages.
@@ -352,7 +352,7 @@ Namespace Model.Configuration.IP.SmartSense.Compilation.Default
             Return editionPages
         End Function
 
-        Public Function BuildMainPageBodyEditionPage(editComponent As SmartSenseAdvancedComponent) As SmartSenseLayoutPage Implements ISmartSenseCompilationLayoutBuilder.BuildMainPageBodyEditionPage
+        Public Function BuildMainPageBodyEditionPage(editComponent As SmartSenseAdvancedComponent) As SmartSenseLayoutPage
             Dim editPage As SmartSenseLayoutPage = ComponentManager.CreateComponent(Of SmartSenseLayoutPage)
             Dim componentControl As SmartSenseLayoutControl = Nothing
 
@@ -387,7 +387,7 @@ Namespace Model.Configuration.IP.SmartSense.Compilation.Default
         End Function
 
         Public Function BuildMainPageBodyTemperatureSetpointEditor(temperatureEditComponent As SmartSenseSpaceTempEditComponent) _
-                                      As SmartSenseLayoutComponent Implements ISmartSenseCompilationLayoutBuilder.BuildMainPageBodyTemperatureSetpointEditor
+                                      As SmartSenseLayoutComponent
             Dim tempSetpointEditor As SmartSenseTemperatureSetpointEditor = ComponentManager.CreateComponent(Of SmartSenseTemperatureSetpointEditor)
             tempSetpointEditor.Alignment.Value = SmartSenseLayoutComponentAlignment.CenterCenter
             tempSetpointEditor.Name.Value = temperatureEditComponent.Name.Value
@@ -401,7 +401,7 @@ Namespace Model.Configuration.IP.SmartSense.Compilation.Default
             Return tempSetpointEditor
         End Function
 
-        Public Function BuildScenesPage() As SmartSenseLayoutComponent Implements ISmartSenseCompilationLayoutBuilder.BuildScenesPage
+        Public Function BuildScenesPage() As SmartSenseLayoutComponent
             ' The scenes and settings pages are created empty, with only a name. They still take
             ' positions two and three in the outer viewer.
             Dim scenesPage As SmartSenseLayoutComponent = ComponentManager.CreateComponent(Of SmartSenseLayoutPage)
@@ -409,7 +409,7 @@ Namespace Model.Configuration.IP.SmartSense.Compilation.Default
             Return scenesPage
         End Function
 
-        Public Function BuildSettingsPage() As SmartSenseLayoutComponent Implements ISmartSenseCompilationLayoutBuilder.BuildSettingsPage
+        Public Function BuildSettingsPage() As SmartSenseLayoutComponent
             Dim settingsPage As SmartSenseLayoutComponent = ComponentManager.CreateComponent(Of SmartSenseLayoutPage)
             settingsPage.Name.Value = "settings"
             Return settingsPage

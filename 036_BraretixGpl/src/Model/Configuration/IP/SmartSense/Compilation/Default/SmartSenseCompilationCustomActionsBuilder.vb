@@ -11,7 +11,7 @@ Public Class SmartSenseCompilationCustomActionsBuilder
 	Private m_ModuleOutput As SmartSenseModuleCompilationOutput
 	Private m_SimpleConfig As SmartSenseSimpleConfigurationResource
 
-	Public ReadOnly Property ModuleOutput() As SmartSenseModuleCompilationOutput
+	Public ReadOnly Property ModuleOutput() As SmartSenseModuleCompilationOutput Implements ISmartSenseCompilationCustomActionsBuilder.ModuleOutput
 		Get
 			Return m_ModuleOutput
 		End Get

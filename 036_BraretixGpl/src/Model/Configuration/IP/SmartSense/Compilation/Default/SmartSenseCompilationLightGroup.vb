@@ -21,7 +21,7 @@ Public Class SmartSenseCompilationLightGroup
 	<XmlRepresentation(XmlRepresentation.Node), _
 		XmlElementName("Mode"), _
 		ValueRepresentation(ValueRepresentation.Number), _
-		DefaultValue(SmartSenseLightMode.Standard)> _
+		DefaultValue(SmartSenseLightMode.OnOff)> _
 	Public ReadOnly Property LightMode() As GenericProperty(Of SmartSenseLightMode)
 		Get
 			' The key must match the name registered in InitializeProperties, or this lookup
@@ -115,7 +115,7 @@ Public Class SmartSenseCompilationLightGroupDefinition
 	<XmlRepresentation(XmlRepresentation.Node), _
 		XmlElementName("Mode"), _
 		ValueRepresentation(ValueRepresentation.Number), _
-		DefaultValue(SmartSenseLightMode.Standard)> _
+		DefaultValue(SmartSenseLightMode.OnOff)> _
 	Public ReadOnly Property LightMode() As GenericProperty(Of SmartSenseLightMode)
 		Get
 			Return CType(Me.Properties("LightMode"), GenericProperty(Of SmartSenseLightMode))

@@ -24,7 +24,7 @@ Namespace Model.Configuration.IP.SmartSense.Compilation.Default
 #End Region 'Attributes
 
 #Region "Properties"
-        Public ReadOnly Property ModuleOutput As SmartSenseModuleCompilationOutput
+        Public ReadOnly Property ModuleOutput As SmartSenseModuleCompilationOutput Implements ISmartSenseCompilationGroupDefinitionBuilder.ModuleOutput
             Get
                 Return m_ModuleOutput
             End Get

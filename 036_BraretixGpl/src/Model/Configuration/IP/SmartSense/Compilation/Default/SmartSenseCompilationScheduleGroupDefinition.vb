@@ -37,7 +37,7 @@ Public Class SmartSenseCompilationScheduleGroupDefinition
 	''' <summary>
 	''' Group ScheduleMode
 	''' </summary>
-	<XmlVisible(False), XmlRepresentation(XmlRepresentation.Node), XmlElementName("Mode"), ValueRepresentation(ValueRepresentation.Number), DefaultValue(SmartSenseScheduleMode.Timed)> _
+	<XmlVisible(False), XmlRepresentation(XmlRepresentation.Node), XmlElementName("Mode"), ValueRepresentation(ValueRepresentation.Number), DefaultValue(SmartSenseScheduleMode.SingleSetpointSchedule)> _
 	 Public ReadOnly Property ScheduleMode() As GenericProperty(Of SmartSenseScheduleMode)
 		Get
 			Return CType(Me.Properties("ScheduleMode"), GenericProperty(Of SmartSenseScheduleMode))

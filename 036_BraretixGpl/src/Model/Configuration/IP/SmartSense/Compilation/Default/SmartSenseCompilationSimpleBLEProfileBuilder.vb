@@ -25,7 +25,7 @@ Namespace Model.Configuration.IP.SmartSense.Compilation.Default
 #End Region
 
 #Region "Properties"
-      Public ReadOnly Property ModuleOutput As SmartSenseModuleCompilationOutput
+      Public ReadOnly Property ModuleOutput As SmartSenseModuleCompilationOutput Implements ISmartSenseCompilationBLEProfileBuilder.ModuleOutput
          Get
             Return m_ModuleOutput
          End Get

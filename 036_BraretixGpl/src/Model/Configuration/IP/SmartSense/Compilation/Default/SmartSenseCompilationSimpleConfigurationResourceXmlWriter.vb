@@ -7,7 +7,7 @@ Imports Braretix.Gpl.Model.Shapes.Platforms
 
 Namespace Model.Configuration.IP.SmartSense.Compilation.Default
 Partial Public Class SmartSenseCompilationSimpleConfigurationResourceXmlWriter
-    Inherits SmartSenseCompilationConfigurationResourceXmlWriter
+    Inherits SmartSenseConfigurationResourceXmlWriter
 
 End Class
 End Namespace

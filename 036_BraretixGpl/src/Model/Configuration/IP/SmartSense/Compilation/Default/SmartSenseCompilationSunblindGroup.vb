@@ -244,7 +244,7 @@ Namespace Model.Configuration.IP.SmartSense.Compilation.Default
 #End Region 'Attributes
 
 #Region "Properties"
-        Public ReadOnly Property ModuleOutput As SmartSenseModuleCompilationOutput
+        Public ReadOnly Property ModuleOutput As SmartSenseModuleCompilationOutput Implements ISmartSenseCompilationGroupDefinitionBuilder.ModuleOutput
             Get
                 Return m_ModuleOutput
             End Get
@@ -360,7 +360,7 @@ Namespace Model.Configuration.IP.SmartSense.Compilation.Default
         ''' Select Case True compares property references by identity. Other properties, and
         ''' registers with a value other than -1, fall through to the base writer.
         ''' </summary>
-        Protected Overrides Sub WritePropertyToXmlNode(prop As ObjectProperty, node As Xml.XmlNode)
+        Protected Overrides Sub WritePropertyToXmlNode(prop As ObjectProperty, node As System.Xml.XmlNode)
             Select Case True
                 Case prop Is ObjectToWrite.GlobalTranslationCommandRegister
                     If ObjectToWrite.GlobalTranslationCommandRegister.Value = -1 Then Exit Sub
@@ -408,7 +408,7 @@ Namespace Model.Configuration.IP.SmartSense.Compilation.Default
         ''' The property is matched by reference. Only a register equal to -1 is skipped; everything
         ''' else goes to the base writer.
         ''' </summary>
-        Protected Overrides Sub WritePropertyToXmlNode(prop As ObjectProperty, node As Xml.XmlNode)
+        Protected Overrides Sub WritePropertyToXmlNode(prop As ObjectProperty, node As System.Xml.XmlNode)
             Select Case True
                 Case prop Is ObjectToWrite.TranslationCommandRegister
                     If ObjectToWrite.TranslationCommandRegister.Value = -1 Then Exit Sub
