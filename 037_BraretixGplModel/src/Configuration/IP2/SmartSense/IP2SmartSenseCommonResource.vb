@@ -80,11 +80,37 @@ Namespace Configuration.IP2.SmartSense
 
 #Region "Implementation of IResource"
 
-        Public ReadOnly Property Id As String Implements IResource.Id
+        Public ReadOnly Property Id As String Implements IGfxConfigurableObject.Id
             Get
                 Return Me.GetResourceConfigurationId()
             End Get
         End Property
+
+#End Region
+
+#Region "Implementation of IIP2ConfigurationRequestProvider"
+
+        ' As the module resource: at most one request of each kind, none when it cannot be created.
+        Public Function ProvideWriteRequests() As List(Of IP2ConfigurationRequest) Implements IIP2Resource.ProvideWriteRequests
+            Dim requests = New List(Of IP2ConfigurationRequest)
+            Dim request = Me.CreateDeviceConfigurationWriteRequest()
+            If request IsNot Nothing Then requests.Add(request)
+            Return requests
+        End Function
+
+        Public Function ProvideReadRequests() As List(Of IP2ConfigurationRequest) Implements IIP2Resource.ProvideReadRequests
+            Dim requests = New List(Of IP2ConfigurationRequest)
+            Dim request = Me.CreateDeviceConfigurationReadRequest()
+            If request IsNot Nothing Then requests.Add(request)
+            Return requests
+        End Function
+
+        Public Function ProvideDeleteRequests() As List(Of IP2ConfigurationRequest) Implements IIP2Resource.ProvideDeleteRequests
+            Dim requests = New List(Of IP2ConfigurationRequest)
+            Dim request = Me.CreateDeviceConfigurationDeleteRequest()
+            If request IsNot Nothing Then requests.Add(request)
+            Return requests
+        End Function
 
 #End Region
 

@@ -94,7 +94,7 @@ Namespace Configuration.IP2.SmartSense
         ''' <summary>
         ''' The binding owner Id is the resource configuration id, not the Guid below.
         ''' </summary>
-        Public Overloads ReadOnly Property Id As String Implements IBindingOwner.Id
+        Public Overloads ReadOnly Property Id As String Implements IGfxConfigurableObject.Id
             Get
                 Return Me.GetResourceConfigurationId()
             End Get
@@ -106,7 +106,7 @@ Namespace Configuration.IP2.SmartSense
             End Get
         End Property
 
-        Public ReadOnly Property BindingManager As IP2ResourceBindingManager Implements IBindingOwner.BindingManager
+        Public ReadOnly Property BindingManager As IP2ResourceBindingManager
             Get
                 Return m_BindingManager
             End Get

@@ -102,7 +102,7 @@ Namespace Configuration.IP2.SmartSense
         ''' one of these keys. An unsupported ObjectType or InputType makes this getter throw
         ''' InvalidOperationException.
         ''' </summary>
-        Public ReadOnly Property FormatParameters() As Dictionary(Of String, ComponentFormatParameter) Implements IIP2RuntimeObjectsProvider.FormatParameters
+        Public ReadOnly Property FormatParameters() As Dictionary(Of String, ComponentFormatParameter) Implements IComponentFormatParameterProvider.FormatParameters
             Get
                 Dim formatParams = GetComponentFormatParameters()
 
@@ -123,7 +123,7 @@ Namespace Configuration.IP2.SmartSense
 
 #Region "IBindingOwner"
 
-        Public ReadOnly Property Id As String Implements IIP2RuntimeObjectsProvider.Id, IIP2BindingUriProvider.Id
+        Public ReadOnly Property Id As String Implements IGfxConfigurableObject.Id
             Get
                 Return GetResourceConfigurationId()
             End Get
@@ -135,7 +135,7 @@ Namespace Configuration.IP2.SmartSense
             End Get
         End Property
 
-        Public ReadOnly Property BindingManager As IP2ResourceBindingManager Implements IIP2Resource.BindingManager
+        Public ReadOnly Property BindingManager As IP2ResourceBindingManager
             Get
                 Return Me.m_BindingManager
             End Get
