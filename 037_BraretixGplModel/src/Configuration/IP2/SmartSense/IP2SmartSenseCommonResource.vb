@@ -88,32 +88,6 @@ Namespace Configuration.IP2.SmartSense
 
 #End Region
 
-#Region "Implementation of IIP2ConfigurationRequestProvider"
-
-        ' As the module resource: at most one request of each kind, none when it cannot be created.
-        Public Function ProvideWriteRequests() As List(Of IP2ConfigurationRequest) Implements IIP2Resource.ProvideWriteRequests
-            Dim requests = New List(Of IP2ConfigurationRequest)
-            Dim request = Me.CreateDeviceConfigurationWriteRequest()
-            If request IsNot Nothing Then requests.Add(request)
-            Return requests
-        End Function
-
-        Public Function ProvideReadRequests() As List(Of IP2ConfigurationRequest) Implements IIP2Resource.ProvideReadRequests
-            Dim requests = New List(Of IP2ConfigurationRequest)
-            Dim request = Me.CreateDeviceConfigurationReadRequest()
-            If request IsNot Nothing Then requests.Add(request)
-            Return requests
-        End Function
-
-        Public Function ProvideDeleteRequests() As List(Of IP2ConfigurationRequest) Implements IIP2Resource.ProvideDeleteRequests
-            Dim requests = New List(Of IP2ConfigurationRequest)
-            Dim request = Me.CreateDeviceConfigurationDeleteRequest()
-            If request IsNot Nothing Then requests.Add(request)
-            Return requests
-        End Function
-
-#End Region
-
 #Region "Implementation of IBindingOwner"
 
         ''' <summary>
@@ -472,7 +446,7 @@ Namespace Configuration.IP2.SmartSense
         ''' Provide the write requests.
         ''' </summary>
         ''' <returns>The list of configuration requests.</returns>
-        Public Function ProvideWriteRequests() As List(Of IP2ConfigurationRequest)
+        Public Function ProvideWriteRequests() As List(Of IP2ConfigurationRequest) Implements IIP2Resource.ProvideWriteRequests
             Dim requests As New List(Of IP2ConfigurationRequest)
 
             Dim writeRequest = Me.CreateDeviceConfigurationWriteRequest()
@@ -487,7 +461,7 @@ Namespace Configuration.IP2.SmartSense
         ''' Provide the read requests.
         ''' </summary>
         ''' <returns>The list of configuration requests.</returns>
-        Public Function ProvideReadRequests() As List(Of IP2ConfigurationRequest)
+        Public Function ProvideReadRequests() As List(Of IP2ConfigurationRequest) Implements IIP2Resource.ProvideReadRequests
             Dim requests As New List(Of IP2ConfigurationRequest)
 
             Dim readRequest = Me.CreateDeviceConfigurationReadRequest()
@@ -550,7 +524,7 @@ Namespace Configuration.IP2.SmartSense
         ''' Provide the delete requests.
         ''' </summary>
         ''' <returns>The list of configuration requests.</returns>
-        Public Function ProvideDeleteRequests() As List(Of IP2ConfigurationRequest)
+        Public Function ProvideDeleteRequests() As List(Of IP2ConfigurationRequest) Implements IIP2Resource.ProvideDeleteRequests
             Dim requests As New List(Of IP2ConfigurationRequest)
 
             Dim deleteRequest = Me.CreateDeviceConfigurationDeleteRequest()

@@ -111,11 +111,11 @@ Namespace Platforms.IP2.SmartSense
 
 		Public Overrides Sub InitializeEnumMemberRepresentationMapper(enumMemberRepresentationMapper As Braretix.Shared.Tools.EnumMemberRepresentationMapper)
 			' Each model type maps to text identical to its member name.
-			enumMemberRepresentationMapper.AddToMap(Configuration.IP.SmartSense.SmartSenseModelType.Unitouch, "Unitouch")
-			enumMemberRepresentationMapper.AddToMap(Configuration.IP.SmartSense.SmartSenseModelType.UnitouchH, "UnitouchH")
-			enumMemberRepresentationMapper.AddToMap(Configuration.IP.SmartSense.SmartSenseModelType.UnitouchCH, "UnitouchCH")
-			enumMemberRepresentationMapper.AddToMap(Configuration.IP.SmartSense.SmartSenseModelType.EcMultiSensorBle, "EcMultiSensorBle")
-			enumMemberRepresentationMapper.AddToMap(Configuration.IP.SmartSense.SmartSenseModelType.Stat, "Stat")
+			enumMemberRepresentationMapper.AddToMap(Configuration.IP.SmartSense.SmartSenseModelType.ECSmartSense, "Unitouch")
+			enumMemberRepresentationMapper.AddToMap(Configuration.IP.SmartSense.SmartSenseModelType.ECSmartSenseH, "UnitouchH")
+			enumMemberRepresentationMapper.AddToMap(Configuration.IP.SmartSense.SmartSenseModelType.ECSmartSenseHC, "UnitouchCH")
+			enumMemberRepresentationMapper.AddToMap(Configuration.IP.SmartSense.SmartSenseModelType.ECMultiSensorBLE, "EcMultiSensorBle")
+			enumMemberRepresentationMapper.AddToMap(Configuration.IP.SmartSense.SmartSenseModelType.ECIPThermostat, "Stat")
 
 		End Sub
 

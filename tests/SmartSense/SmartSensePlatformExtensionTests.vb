@@ -1,0 +1,25 @@
+Imports Braretix.Gpl.Model.Configuration.IP.SmartSense
+Imports Braretix.Gpl.Model.Platforms.IP.SmartSense
+Imports Braretix.Gpl.Model.Shapes.Blocks.IP.SmartSense
+
+''' <summary>The SmartSense plug-in's model side as the IP platform takes it in (035).</summary>
+Public Class SmartSensePlatformExtensionTests
+
+    <Fact>
+    Public Sub RegistrationPutsTheResourcesToolboxAndTemplateOnThePlatform()
+        Dim extension As New SmartSensePlatformExtension(Nothing)
+
+        Assert.Contains(GetType(SmartSenseModuleResource), extension.SupportedResourceTypes)
+        Assert.Contains(GetType(SmartSenseModule), extension.DefaultToolboxExtensions.SelectMany(Function(t) t.Groups).SelectMany(Function(g) g.Elements).Select(Function(e) e.Type))
+        Dim template As New Xml.XmlDocument()
+        template.LoadXml(extension.GetDeviceTemplateExtension())
+        Assert.NotNull(template.SelectSingleNode("/DeviceTemplates/DeviceTemplate/Components/SmartSenseModule"))
+    End Sub
+
+    <Fact>
+    Public Sub TheTemplateFilesAreReadFromTheResourcesTheCodeNames()
+        Assert.Null(SmartSenseValueTemplateManager.GetValueTemplate("none"))
+        Assert.Null(SmartSenseStandardImageSetsManager.GetEnumerationDefaultImageSet("none"))
+    End Sub
+
+End Class
