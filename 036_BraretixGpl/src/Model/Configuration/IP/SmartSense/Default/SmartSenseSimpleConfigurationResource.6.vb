@@ -102,10 +102,10 @@ Partial Public Class SmartSenseSimpleConfigurationResource
                     If Me.ShowTemperature.Value Then
                         scope.BatchUpdater.QueuePropertyAttributeAddition(Me.TemperatureValue.Value.ValueIndex, New OperationalAttribute(True))
                     Else
-                        scope.BatchUpdater.QueuePropertyAttributeAddition(Me.TemperatureValue.Value.ValueIndex, New OperationalAttribute(False, PropertyOperationState.NotApplicableToTheCurrentConfiguration))
+                        scope.BatchUpdater.QueuePropertyAttributeAddition(Me.TemperatureValue.Value.ValueIndex, New OperationalAttribute(False, PropertyOperationState.Hidden))
                     End If
                 Case Else
-                    scope.BatchUpdater.QueuePropertyAttributeAddition(Me.TemperatureValue.Value.ValueIndex, New OperationalAttribute(False, PropertyOperationState.NotApplicableToTheCurrentConfiguration))
+                    scope.BatchUpdater.QueuePropertyAttributeAddition(Me.TemperatureValue.Value.ValueIndex, New OperationalAttribute(False, PropertyOperationState.Hidden))
             End Select
         End Using
     End Sub
@@ -121,10 +121,10 @@ Partial Public Class SmartSenseSimpleConfigurationResource
                     If Me.ShowHumidity.Value Then
                         scope.BatchUpdater.QueuePropertyAttributeAddition(Me.HumidityValue.Value.ValueIndex, New OperationalAttribute(True))
                     Else
-                        scope.BatchUpdater.QueuePropertyAttributeAddition(Me.HumidityValue.Value.ValueIndex, New OperationalAttribute(False, PropertyOperationState.NotApplicableToTheCurrentConfiguration))
+                        scope.BatchUpdater.QueuePropertyAttributeAddition(Me.HumidityValue.Value.ValueIndex, New OperationalAttribute(False, PropertyOperationState.Hidden))
                     End If
                 Case Else
-                    scope.BatchUpdater.QueuePropertyAttributeAddition(Me.HumidityValue.Value.ValueIndex, New OperationalAttribute(False, PropertyOperationState.NotApplicableToTheCurrentConfiguration))
+                    scope.BatchUpdater.QueuePropertyAttributeAddition(Me.HumidityValue.Value.ValueIndex, New OperationalAttribute(False, PropertyOperationState.Hidden))
             End Select
         End Using
     End Sub
@@ -140,10 +140,10 @@ Partial Public Class SmartSenseSimpleConfigurationResource
                     If Me.ShowCo2.Value Then
                         scope.BatchUpdater.QueuePropertyAttributeAddition(Me.Co2Value.Value.ValueIndex, New OperationalAttribute(True))
                     Else
-                        scope.BatchUpdater.QueuePropertyAttributeAddition(Me.Co2Value.Value.ValueIndex, New OperationalAttribute(False, PropertyOperationState.NotApplicableToTheCurrentConfiguration))
+                        scope.BatchUpdater.QueuePropertyAttributeAddition(Me.Co2Value.Value.ValueIndex, New OperationalAttribute(False, PropertyOperationState.Hidden))
                     End If
                 Case Else
-                    scope.BatchUpdater.QueuePropertyAttributeAddition(Me.Co2Value.Value.ValueIndex, New OperationalAttribute(False, PropertyOperationState.NotApplicableToTheCurrentConfiguration))
+                    scope.BatchUpdater.QueuePropertyAttributeAddition(Me.Co2Value.Value.ValueIndex, New OperationalAttribute(False, PropertyOperationState.Hidden))
             End Select
         End Using
     End Sub
@@ -159,10 +159,10 @@ Partial Public Class SmartSenseSimpleConfigurationResource
                     If Me.ShowEcoVue.Value Then
                         scope.BatchUpdater.QueuePropertyAttributeAddition(Me.EcoVueValue.Value.ValueIndex, New OperationalAttribute(True))
                     Else
-                        scope.BatchUpdater.QueuePropertyAttributeAddition(Me.EcoVueValue.Value.ValueIndex, New OperationalAttribute(False, PropertyOperationState.NotApplicableToTheCurrentConfiguration))
+                        scope.BatchUpdater.QueuePropertyAttributeAddition(Me.EcoVueValue.Value.ValueIndex, New OperationalAttribute(False, PropertyOperationState.Hidden))
                     End If
                 Case Else
-                    scope.BatchUpdater.QueuePropertyAttributeAddition(Me.EcoVueValue.Value.ValueIndex, New OperationalAttribute(False, PropertyOperationState.NotApplicableToTheCurrentConfiguration))
+                    scope.BatchUpdater.QueuePropertyAttributeAddition(Me.EcoVueValue.Value.ValueIndex, New OperationalAttribute(False, PropertyOperationState.Hidden))
             End Select
         End Using
     End Sub
@@ -178,10 +178,10 @@ Partial Public Class SmartSenseSimpleConfigurationResource
                     If Me.ShowOccupancy.Value Then
                         scope.BatchUpdater.QueuePropertyAttributeAddition(Me.OccupancyValue.Value.ValueIndex, New OperationalAttribute(True))
                     Else
-                        scope.BatchUpdater.QueuePropertyAttributeAddition(Me.OccupancyValue.Value.ValueIndex, New OperationalAttribute(False, PropertyOperationState.NotApplicableToTheCurrentConfiguration))
+                        scope.BatchUpdater.QueuePropertyAttributeAddition(Me.OccupancyValue.Value.ValueIndex, New OperationalAttribute(False, PropertyOperationState.Hidden))
                     End If
                 Case Else
-                    scope.BatchUpdater.QueuePropertyAttributeAddition(Me.OccupancyValue.Value.ValueIndex, New OperationalAttribute(False, PropertyOperationState.NotApplicableToTheCurrentConfiguration))
+                    scope.BatchUpdater.QueuePropertyAttributeAddition(Me.OccupancyValue.Value.ValueIndex, New OperationalAttribute(False, PropertyOperationState.Hidden))
             End Select
         End Using
     End Sub
@@ -196,10 +196,10 @@ Partial Public Class SmartSenseSimpleConfigurationResource
                     If Me.ShowTemperatureSetpoint.Value Then
                         scope.BatchUpdater.QueuePropertyAttributeAddition(Me.TemperatureSetpointSupportAutoMode, New OperationalAttribute(True))
                     Else
-                        scope.BatchUpdater.QueuePropertyAttributeAddition(Me.TemperatureSetpointSupportAutoMode, New OperationalAttribute(False, PropertyOperationState.NotApplicableToTheCurrentConfiguration))
+                        scope.BatchUpdater.QueuePropertyAttributeAddition(Me.TemperatureSetpointSupportAutoMode, New OperationalAttribute(False, PropertyOperationState.Hidden))
                     End If
                 Case Else
-                    scope.BatchUpdater.QueuePropertyAttributeAddition(Me.TemperatureSetpointSupportAutoMode, New OperationalAttribute(False, PropertyOperationState.NotApplicableToTheCurrentConfiguration))
+                    scope.BatchUpdater.QueuePropertyAttributeAddition(Me.TemperatureSetpointSupportAutoMode, New OperationalAttribute(False, PropertyOperationState.Hidden))
             End Select
         End Using
     End Sub
@@ -215,10 +215,10 @@ Partial Public Class SmartSenseSimpleConfigurationResource
                     If Me.ShowTemperatureSetpoint.Value Then
                         scope.BatchUpdater.QueuePropertyAttributeAddition(Me.TemperatureSetpointValue.Value.ValueIndex, New OperationalAttribute(True))
                     Else
-                        scope.BatchUpdater.QueuePropertyAttributeAddition(Me.TemperatureSetpointValue.Value.ValueIndex, New OperationalAttribute(False, PropertyOperationState.NotApplicableToTheCurrentConfiguration))
+                        scope.BatchUpdater.QueuePropertyAttributeAddition(Me.TemperatureSetpointValue.Value.ValueIndex, New OperationalAttribute(False, PropertyOperationState.Hidden))
                     End If
                 Case Else
-                    scope.BatchUpdater.QueuePropertyAttributeAddition(Me.TemperatureSetpointValue.Value.ValueIndex, New OperationalAttribute(False, PropertyOperationState.NotApplicableToTheCurrentConfiguration))
+                    scope.BatchUpdater.QueuePropertyAttributeAddition(Me.TemperatureSetpointValue.Value.ValueIndex, New OperationalAttribute(False, PropertyOperationState.Hidden))
             End Select
         End Using
     End Sub
@@ -235,10 +235,10 @@ Partial Public Class SmartSenseSimpleConfigurationResource
                     If Me.ShowTemperatureSetpoint.Value Then
                         scope.BatchUpdater.QueuePropertyAttributeAddition(Me.TemperatureSetpointFeedbackValue.Value.ValueIndex, New OperationalAttribute(True))
                     Else
-                        scope.BatchUpdater.QueuePropertyAttributeAddition(Me.TemperatureSetpointFeedbackValue.Value.ValueIndex, New OperationalAttribute(False, PropertyOperationState.NotApplicableToTheCurrentConfiguration))
+                        scope.BatchUpdater.QueuePropertyAttributeAddition(Me.TemperatureSetpointFeedbackValue.Value.ValueIndex, New OperationalAttribute(False, PropertyOperationState.Hidden))
                     End If
                 Case Else
-                    scope.BatchUpdater.QueuePropertyAttributeAddition(Me.TemperatureSetpointFeedbackValue.Value.ValueIndex, New OperationalAttribute(False, PropertyOperationState.NotApplicableToTheCurrentConfiguration))
+                    scope.BatchUpdater.QueuePropertyAttributeAddition(Me.TemperatureSetpointFeedbackValue.Value.ValueIndex, New OperationalAttribute(False, PropertyOperationState.Hidden))
             End Select
         End Using
     End Sub
@@ -259,7 +259,7 @@ Partial Public Class SmartSenseSimpleConfigurationResource
                         If Me.TemperatureSetpointLimitMode.Value = SmartSenseLimitMode.Range Then
                             scope.BatchUpdater.QueuePropertyAttributeAddition(Me.TemperatureSetpointDefault, New OperationalAttribute(True))
                         Else
-                            scope.BatchUpdater.QueuePropertyAttributeAddition(Me.TemperatureSetpointDefault, New OperationalAttribute(False, PropertyOperationState.NotApplicableToTheCurrentValue))
+                            scope.BatchUpdater.QueuePropertyAttributeAddition(Me.TemperatureSetpointDefault, New OperationalAttribute(False, PropertyOperationState.Hidden))
                         End If
                     Else
                         ' With the setpoint hidden, the limit mode still picks the reason. Range
@@ -267,16 +267,16 @@ Partial Public Class SmartSenseSimpleConfigurationResource
                         ' NotApplicableToTheCurrentValue, the same reason used when the setpoint
                         ' is shown.
                         If Me.TemperatureSetpointLimitMode.Value = SmartSenseLimitMode.Range Then
-                            scope.BatchUpdater.QueuePropertyAttributeAddition(Me.TemperatureSetpointDefault, New OperationalAttribute(False, PropertyOperationState.NotApplicableToTheCurrentConfiguration))
+                            scope.BatchUpdater.QueuePropertyAttributeAddition(Me.TemperatureSetpointDefault, New OperationalAttribute(False, PropertyOperationState.Hidden))
                         Else
-                            scope.BatchUpdater.QueuePropertyAttributeAddition(Me.TemperatureSetpointDefault, New OperationalAttribute(False, PropertyOperationState.NotApplicableToTheCurrentValue))
+                            scope.BatchUpdater.QueuePropertyAttributeAddition(Me.TemperatureSetpointDefault, New OperationalAttribute(False, PropertyOperationState.Hidden))
                         End If
                     End If
                 ' Outside Assign the default is marked NotApplicableToTheCurrentConfiguration,
                 ' whatever the limit mode is. The min, max and relative limits use
                 ' NotApplicableToTheCurrentValue here instead.
                 Case Else
-                    scope.BatchUpdater.QueuePropertyAttributeAddition(Me.TemperatureSetpointDefault, New OperationalAttribute(False, PropertyOperationState.NotApplicableToTheCurrentConfiguration))
+                    scope.BatchUpdater.QueuePropertyAttributeAddition(Me.TemperatureSetpointDefault, New OperationalAttribute(False, PropertyOperationState.Hidden))
             End Select
         End Using
     End Sub
@@ -288,10 +288,10 @@ Partial Public Class SmartSenseSimpleConfigurationResource
                     If Me.ShowTemperatureSetpoint.Value Then
                         scope.BatchUpdater.QueuePropertyAttributeAddition(Me.TemperatureSetpointIncrement, New OperationalAttribute(True))
                     Else
-                        scope.BatchUpdater.QueuePropertyAttributeAddition(Me.TemperatureSetpointIncrement, New OperationalAttribute(False, PropertyOperationState.NotApplicableToTheCurrentConfiguration))
+                        scope.BatchUpdater.QueuePropertyAttributeAddition(Me.TemperatureSetpointIncrement, New OperationalAttribute(False, PropertyOperationState.Hidden))
                     End If
                 Case Else
-                    scope.BatchUpdater.QueuePropertyAttributeAddition(Me.TemperatureSetpointIncrement, New OperationalAttribute(False, PropertyOperationState.NotApplicableToTheCurrentConfiguration))
+                    scope.BatchUpdater.QueuePropertyAttributeAddition(Me.TemperatureSetpointIncrement, New OperationalAttribute(False, PropertyOperationState.Hidden))
             End Select
         End Using
     End Sub
@@ -307,10 +307,10 @@ Partial Public Class SmartSenseSimpleConfigurationResource
                     If Me.ShowTemperatureSetpoint.Value Then
                         scope.BatchUpdater.QueuePropertyAttributeAddition(Me.TemperatureSetpointLimitMode, New OperationalAttribute(True))
                     Else
-                        scope.BatchUpdater.QueuePropertyAttributeAddition(Me.TemperatureSetpointLimitMode, New OperationalAttribute(False, PropertyOperationState.NotApplicableToTheCurrentConfiguration))
+                        scope.BatchUpdater.QueuePropertyAttributeAddition(Me.TemperatureSetpointLimitMode, New OperationalAttribute(False, PropertyOperationState.Hidden))
                     End If
                 Case Else
-                    scope.BatchUpdater.QueuePropertyAttributeAddition(Me.TemperatureSetpointLimitMode, New OperationalAttribute(False, PropertyOperationState.NotApplicableToTheCurrentConfiguration))
+                    scope.BatchUpdater.QueuePropertyAttributeAddition(Me.TemperatureSetpointLimitMode, New OperationalAttribute(False, PropertyOperationState.Hidden))
             End Select
         End Using
     End Sub
@@ -328,19 +328,19 @@ Partial Public Class SmartSenseSimpleConfigurationResource
                         If Me.TemperatureSetpointLimitMode.Value = SmartSenseLimitMode.Range Then
                             scope.BatchUpdater.QueuePropertyAttributeAddition(Me.TemperatureSetpointLimitRangeMinValue, New OperationalAttribute(True))
                         Else
-                            scope.BatchUpdater.QueuePropertyAttributeAddition(Me.TemperatureSetpointLimitRangeMinValue, New OperationalAttribute(False, PropertyOperationState.NotApplicableToTheCurrentValue))
+                            scope.BatchUpdater.QueuePropertyAttributeAddition(Me.TemperatureSetpointLimitRangeMinValue, New OperationalAttribute(False, PropertyOperationState.Hidden))
                         End If
                     Else
                         If Me.TemperatureSetpointLimitMode.Value = SmartSenseLimitMode.Range Then
-                            scope.BatchUpdater.QueuePropertyAttributeAddition(Me.TemperatureSetpointLimitRangeMinValue, New OperationalAttribute(False, PropertyOperationState.NotApplicableToTheCurrentConfiguration))
+                            scope.BatchUpdater.QueuePropertyAttributeAddition(Me.TemperatureSetpointLimitRangeMinValue, New OperationalAttribute(False, PropertyOperationState.Hidden))
                         Else
-                            scope.BatchUpdater.QueuePropertyAttributeAddition(Me.TemperatureSetpointLimitRangeMinValue, New OperationalAttribute(False, PropertyOperationState.NotApplicableToTheCurrentValue))
+                            scope.BatchUpdater.QueuePropertyAttributeAddition(Me.TemperatureSetpointLimitRangeMinValue, New OperationalAttribute(False, PropertyOperationState.Hidden))
                         End If
                     End If
                 ' Outside Assign the reason is NotApplicableToTheCurrentValue, unlike the default
                 ' setpoint, which uses NotApplicableToTheCurrentConfiguration here.
                 Case Else
-                    scope.BatchUpdater.QueuePropertyAttributeAddition(Me.TemperatureSetpointLimitRangeMinValue, New OperationalAttribute(False, PropertyOperationState.NotApplicableToTheCurrentValue))
+                    scope.BatchUpdater.QueuePropertyAttributeAddition(Me.TemperatureSetpointLimitRangeMinValue, New OperationalAttribute(False, PropertyOperationState.Hidden))
             End Select
         End Using
     End Sub
@@ -357,17 +357,17 @@ Partial Public Class SmartSenseSimpleConfigurationResource
                         If Me.TemperatureSetpointLimitMode.Value = SmartSenseLimitMode.Range Then
                             scope.BatchUpdater.QueuePropertyAttributeAddition(Me.TemperatureSetpointLimitRangeMaxValue, New OperationalAttribute(True))
                         Else
-                            scope.BatchUpdater.QueuePropertyAttributeAddition(Me.TemperatureSetpointLimitRangeMaxValue, New OperationalAttribute(False, PropertyOperationState.NotApplicableToTheCurrentValue))
+                            scope.BatchUpdater.QueuePropertyAttributeAddition(Me.TemperatureSetpointLimitRangeMaxValue, New OperationalAttribute(False, PropertyOperationState.Hidden))
                         End If
                     Else
                         If Me.TemperatureSetpointLimitMode.Value = SmartSenseLimitMode.Range Then
-                            scope.BatchUpdater.QueuePropertyAttributeAddition(Me.TemperatureSetpointLimitRangeMaxValue, New OperationalAttribute(False, PropertyOperationState.NotApplicableToTheCurrentConfiguration))
+                            scope.BatchUpdater.QueuePropertyAttributeAddition(Me.TemperatureSetpointLimitRangeMaxValue, New OperationalAttribute(False, PropertyOperationState.Hidden))
                         Else
-                            scope.BatchUpdater.QueuePropertyAttributeAddition(Me.TemperatureSetpointLimitRangeMaxValue, New OperationalAttribute(False, PropertyOperationState.NotApplicableToTheCurrentValue))
+                            scope.BatchUpdater.QueuePropertyAttributeAddition(Me.TemperatureSetpointLimitRangeMaxValue, New OperationalAttribute(False, PropertyOperationState.Hidden))
                         End If
                     End If
                 Case Else
-                    scope.BatchUpdater.QueuePropertyAttributeAddition(Me.TemperatureSetpointLimitRangeMaxValue, New OperationalAttribute(False, PropertyOperationState.NotApplicableToTheCurrentValue))
+                    scope.BatchUpdater.QueuePropertyAttributeAddition(Me.TemperatureSetpointLimitRangeMaxValue, New OperationalAttribute(False, PropertyOperationState.Hidden))
             End Select
         End Using
     End Sub
@@ -388,20 +388,20 @@ Partial Public Class SmartSenseSimpleConfigurationResource
                         If Me.TemperatureSetpointLimitMode.Value = SmartSenseLimitMode.Relative Then
                             scope.BatchUpdater.QueuePropertyAttributeAddition(Me.TemperatureSetpointLimitRelativeValue, New OperationalAttribute(True))
                         Else
-                            scope.BatchUpdater.QueuePropertyAttributeAddition(Me.TemperatureSetpointLimitRelativeValue, New OperationalAttribute(False, PropertyOperationState.NotApplicableToTheCurrentValue))
+                            scope.BatchUpdater.QueuePropertyAttributeAddition(Me.TemperatureSetpointLimitRelativeValue, New OperationalAttribute(False, PropertyOperationState.Hidden))
                         End If
                     Else
                         ' With the setpoint hidden, Relative mode gives
                         ' NotApplicableToTheCurrentConfiguration. Any other mode keeps
                         ' NotApplicableToTheCurrentValue.
                         If Me.TemperatureSetpointLimitMode.Value = SmartSenseLimitMode.Relative Then
-                            scope.BatchUpdater.QueuePropertyAttributeAddition(Me.TemperatureSetpointLimitRelativeValue, New OperationalAttribute(False, PropertyOperationState.NotApplicableToTheCurrentConfiguration))
+                            scope.BatchUpdater.QueuePropertyAttributeAddition(Me.TemperatureSetpointLimitRelativeValue, New OperationalAttribute(False, PropertyOperationState.Hidden))
                         Else
-                            scope.BatchUpdater.QueuePropertyAttributeAddition(Me.TemperatureSetpointLimitRelativeValue, New OperationalAttribute(False, PropertyOperationState.NotApplicableToTheCurrentValue))
+                            scope.BatchUpdater.QueuePropertyAttributeAddition(Me.TemperatureSetpointLimitRelativeValue, New OperationalAttribute(False, PropertyOperationState.Hidden))
                         End If
                     End If
                 Case Else
-                    scope.BatchUpdater.QueuePropertyAttributeAddition(Me.TemperatureSetpointLimitRelativeValue, New OperationalAttribute(False, PropertyOperationState.NotApplicableToTheCurrentValue))
+                    scope.BatchUpdater.QueuePropertyAttributeAddition(Me.TemperatureSetpointLimitRelativeValue, New OperationalAttribute(False, PropertyOperationState.Hidden))
             End Select
         End Using
     End Sub

@@ -23,10 +23,10 @@ Namespace Model.Configuration.IP.SmartSense.Default
                         If ShowTemperatureSetpoint.Value Then
                             operationalAttributedBatchUpdateScope.BatchUpdater.QueuePropertyAttributeAddition(HeatingCoolingValue.Value.ValueIndex, New OperationalAttribute(True))
                         Else
-                            operationalAttributedBatchUpdateScope.BatchUpdater.QueuePropertyAttributeAddition(HeatingCoolingValue.Value.ValueIndex, New OperationalAttribute(False, PropertyOperationState.CompletelyHidden))
+                            operationalAttributedBatchUpdateScope.BatchUpdater.QueuePropertyAttributeAddition(HeatingCoolingValue.Value.ValueIndex, New OperationalAttribute(False, PropertyOperationState.Hidden))
                         End If
                     Case Else
-                        operationalAttributedBatchUpdateScope.BatchUpdater.QueuePropertyAttributeAddition(HeatingCoolingValue.Value.ValueIndex, New OperationalAttribute(False, PropertyOperationState.CompletelyHidden))
+                        operationalAttributedBatchUpdateScope.BatchUpdater.QueuePropertyAttributeAddition(HeatingCoolingValue.Value.ValueIndex, New OperationalAttribute(False, PropertyOperationState.Hidden))
                 End Select
             End Using
         End Sub
@@ -42,10 +42,10 @@ Namespace Model.Configuration.IP.SmartSense.Default
                         If ShowFanSpeed.Value Then
                             operationalAttributedBatchUpdateScope.BatchUpdater.QueuePropertyAttributeAddition(FanSpeedMode, New OperationalAttribute(True))
                         Else
-                            operationalAttributedBatchUpdateScope.BatchUpdater.QueuePropertyAttributeAddition(FanSpeedMode, New OperationalAttribute(False, PropertyOperationState.CompletelyHidden))
+                            operationalAttributedBatchUpdateScope.BatchUpdater.QueuePropertyAttributeAddition(FanSpeedMode, New OperationalAttribute(False, PropertyOperationState.Hidden))
                         End If
                     Case Else
-                        operationalAttributedBatchUpdateScope.BatchUpdater.QueuePropertyAttributeAddition(FanSpeedMode, New OperationalAttribute(False, PropertyOperationState.CompletelyHidden))
+                        operationalAttributedBatchUpdateScope.BatchUpdater.QueuePropertyAttributeAddition(FanSpeedMode, New OperationalAttribute(False, PropertyOperationState.Hidden))
                 End Select
             End Using
         End Sub
@@ -64,7 +64,7 @@ Namespace Model.Configuration.IP.SmartSense.Default
                             If ShowFanSpeed.Value Then
                                 operationalAttributedBatchUpdateScope.BatchUpdater.QueuePropertyAttributeAddition(FanSpeedOnOffValue.Value.ValueIndex, New OperationalAttribute(True))
                             Else
-                                operationalAttributedBatchUpdateScope.BatchUpdater.QueuePropertyAttributeAddition(FanSpeedOnOffValue.Value.ValueIndex, New OperationalAttribute(False, PropertyOperationState.CompletelyHidden))
+                                operationalAttributedBatchUpdateScope.BatchUpdater.QueuePropertyAttributeAddition(FanSpeedOnOffValue.Value.ValueIndex, New OperationalAttribute(False, PropertyOperationState.Hidden))
                             End If
                         Else
                             ' A mode mismatch takes precedence over ShowFanSpeed. When
@@ -92,7 +92,7 @@ Namespace Model.Configuration.IP.SmartSense.Default
                             If ShowFanSpeed.Value Then
                                 operationalAttributedBatchUpdateScope.BatchUpdater.QueuePropertyAttributeAddition(FanSpeedOnOffFeedbackValue.Value.ValueIndex, New OperationalAttribute(True))
                             Else
-                                operationalAttributedBatchUpdateScope.BatchUpdater.QueuePropertyAttributeAddition(FanSpeedOnOffFeedbackValue.Value.ValueIndex, New OperationalAttribute(False, PropertyOperationState.CompletelyHidden))
+                                operationalAttributedBatchUpdateScope.BatchUpdater.QueuePropertyAttributeAddition(FanSpeedOnOffFeedbackValue.Value.ValueIndex, New OperationalAttribute(False, PropertyOperationState.Hidden))
                             End If
                         Else
                             operationalAttributedBatchUpdateScope.BatchUpdater.QueuePropertyAttributeAddition(FanSpeedOnOffFeedbackValue.Value.ValueIndex, New OperationalAttribute(False, PropertyOperationState.Disabled))
@@ -115,7 +115,7 @@ Namespace Model.Configuration.IP.SmartSense.Default
                             If ShowFanSpeed.Value Then
                                 operationalAttributedBatchUpdateScope.BatchUpdater.QueuePropertyAttributeAddition(FanSpeedLevelValue.Value.ValueIndex, New OperationalAttribute(True))
                             Else
-                                operationalAttributedBatchUpdateScope.BatchUpdater.QueuePropertyAttributeAddition(FanSpeedLevelValue.Value.ValueIndex, New OperationalAttribute(False, PropertyOperationState.CompletelyHidden))
+                                operationalAttributedBatchUpdateScope.BatchUpdater.QueuePropertyAttributeAddition(FanSpeedLevelValue.Value.ValueIndex, New OperationalAttribute(False, PropertyOperationState.Hidden))
                             End If
                         Else
                             operationalAttributedBatchUpdateScope.BatchUpdater.QueuePropertyAttributeAddition(FanSpeedLevelValue.Value.ValueIndex, New OperationalAttribute(False, PropertyOperationState.Disabled))
@@ -137,7 +137,7 @@ Namespace Model.Configuration.IP.SmartSense.Default
                             If ShowFanSpeed.Value Then
                                 operationalAttributedBatchUpdateScope.BatchUpdater.QueuePropertyAttributeAddition(FanSpeedLevelFeedbackValue.Value.ValueIndex, New OperationalAttribute(True))
                             Else
-                                operationalAttributedBatchUpdateScope.BatchUpdater.QueuePropertyAttributeAddition(FanSpeedLevelFeedbackValue.Value.ValueIndex, New OperationalAttribute(False, PropertyOperationState.CompletelyHidden))
+                                operationalAttributedBatchUpdateScope.BatchUpdater.QueuePropertyAttributeAddition(FanSpeedLevelFeedbackValue.Value.ValueIndex, New OperationalAttribute(False, PropertyOperationState.Hidden))
                             End If
                         Else
                             operationalAttributedBatchUpdateScope.BatchUpdater.QueuePropertyAttributeAddition(FanSpeedLevelFeedbackValue.Value.ValueIndex, New OperationalAttribute(False, PropertyOperationState.Disabled))
@@ -160,7 +160,7 @@ Namespace Model.Configuration.IP.SmartSense.Default
                             If ShowFanSpeed.Value Then
                                 operationalAttributedBatchUpdateScope.BatchUpdater.QueuePropertyAttributeAddition(FanSpeedAnalogValue.Value.ValueIndex, New OperationalAttribute(True))
                             Else
-                                operationalAttributedBatchUpdateScope.BatchUpdater.QueuePropertyAttributeAddition(FanSpeedAnalogValue.Value.ValueIndex, New OperationalAttribute(False, PropertyOperationState.CompletelyHidden))
+                                operationalAttributedBatchUpdateScope.BatchUpdater.QueuePropertyAttributeAddition(FanSpeedAnalogValue.Value.ValueIndex, New OperationalAttribute(False, PropertyOperationState.Hidden))
                             End If
                         Else
                             operationalAttributedBatchUpdateScope.BatchUpdater.QueuePropertyAttributeAddition(FanSpeedAnalogValue.Value.ValueIndex, New OperationalAttribute(False, PropertyOperationState.Disabled))
@@ -182,7 +182,7 @@ Namespace Model.Configuration.IP.SmartSense.Default
                             If ShowFanSpeed.Value Then
                                 operationalAttributedBatchUpdateScope.BatchUpdater.QueuePropertyAttributeAddition(FanSpeedAnalogFeedbackValue.Value.ValueIndex, New OperationalAttribute(True))
                             Else
-                                operationalAttributedBatchUpdateScope.BatchUpdater.QueuePropertyAttributeAddition(FanSpeedAnalogFeedbackValue.Value.ValueIndex, New OperationalAttribute(False, PropertyOperationState.CompletelyHidden))
+                                operationalAttributedBatchUpdateScope.BatchUpdater.QueuePropertyAttributeAddition(FanSpeedAnalogFeedbackValue.Value.ValueIndex, New OperationalAttribute(False, PropertyOperationState.Hidden))
                             End If
                         Else
                             operationalAttributedBatchUpdateScope.BatchUpdater.QueuePropertyAttributeAddition(FanSpeedAnalogFeedbackValue.Value.ValueIndex, New OperationalAttribute(False, PropertyOperationState.Disabled))
@@ -203,10 +203,10 @@ Namespace Model.Configuration.IP.SmartSense.Default
                         If ShowFanSpeed.Value Then
                             operationalAttributedBatchUpdateScope.BatchUpdater.QueuePropertyAttributeAddition(FanSpeedSupportAutoMode, New OperationalAttribute(True))
                         Else
-                            operationalAttributedBatchUpdateScope.BatchUpdater.QueuePropertyAttributeAddition(FanSpeedSupportAutoMode, New OperationalAttribute(False, PropertyOperationState.CompletelyHidden))
+                            operationalAttributedBatchUpdateScope.BatchUpdater.QueuePropertyAttributeAddition(FanSpeedSupportAutoMode, New OperationalAttribute(False, PropertyOperationState.Hidden))
                         End If
                     Case Else
-                        operationalAttributedBatchUpdateScope.BatchUpdater.QueuePropertyAttributeAddition(FanSpeedSupportAutoMode, New OperationalAttribute(False, PropertyOperationState.CompletelyHidden))
+                        operationalAttributedBatchUpdateScope.BatchUpdater.QueuePropertyAttributeAddition(FanSpeedSupportAutoMode, New OperationalAttribute(False, PropertyOperationState.Hidden))
                 End Select
             End Using
         End Sub
@@ -222,10 +222,10 @@ Namespace Model.Configuration.IP.SmartSense.Default
                         If ShowHvacMode.Value Then
                             operationalAttributedBatchUpdateScope.BatchUpdater.QueuePropertyAttributeAddition(HvacModeValue.Value.ValueIndex, New OperationalAttribute(True))
                         Else
-                            operationalAttributedBatchUpdateScope.BatchUpdater.QueuePropertyAttributeAddition(HvacModeValue.Value.ValueIndex, New OperationalAttribute(False, PropertyOperationState.CompletelyHidden))
+                            operationalAttributedBatchUpdateScope.BatchUpdater.QueuePropertyAttributeAddition(HvacModeValue.Value.ValueIndex, New OperationalAttribute(False, PropertyOperationState.Hidden))
                         End If
                     Case Else
-                        operationalAttributedBatchUpdateScope.BatchUpdater.QueuePropertyAttributeAddition(HvacModeValue.Value.ValueIndex, New OperationalAttribute(False, PropertyOperationState.CompletelyHidden))
+                        operationalAttributedBatchUpdateScope.BatchUpdater.QueuePropertyAttributeAddition(HvacModeValue.Value.ValueIndex, New OperationalAttribute(False, PropertyOperationState.Hidden))
                 End Select
             End Using
         End Sub
@@ -245,7 +245,7 @@ Namespace Model.Configuration.IP.SmartSense.Default
                             If ShowHvacMode.Value Then
                                 operationalAttributedBatchUpdateScope.BatchUpdater.QueuePropertyAttributeAddition(HvacModeSupportEcoMode, New OperationalAttribute(True))
                             Else
-                                operationalAttributedBatchUpdateScope.BatchUpdater.QueuePropertyAttributeAddition(HvacModeSupportEcoMode, New OperationalAttribute(False, PropertyOperationState.CompletelyHidden))
+                                operationalAttributedBatchUpdateScope.BatchUpdater.QueuePropertyAttributeAddition(HvacModeSupportEcoMode, New OperationalAttribute(False, PropertyOperationState.Hidden))
                             End If
                         Else
                             operationalAttributedBatchUpdateScope.BatchUpdater.QueuePropertyAttributeAddition(HvacModeSupportEcoMode, New OperationalAttribute(False, PropertyOperationState.Disabled))
@@ -253,7 +253,7 @@ Namespace Model.Configuration.IP.SmartSense.Default
                     Case Else
                         ' This branch is CompletelyHidden, not Disabled as in the not-browsable
                         ' branch above.
-                        operationalAttributedBatchUpdateScope.BatchUpdater.QueuePropertyAttributeAddition(HvacModeSupportEcoMode, New OperationalAttribute(False, PropertyOperationState.CompletelyHidden))
+                        operationalAttributedBatchUpdateScope.BatchUpdater.QueuePropertyAttributeAddition(HvacModeSupportEcoMode, New OperationalAttribute(False, PropertyOperationState.Hidden))
                 End Select
             End Using
         End Sub
@@ -269,10 +269,10 @@ Namespace Model.Configuration.IP.SmartSense.Default
                         If ShowLight.Value Then
                             operationalAttributedBatchUpdateScope.BatchUpdater.QueuePropertyAttributeAddition(LightGroupDefinition.Value.GroupDefinitionIndex, New OperationalAttribute(True))
                         Else
-                            operationalAttributedBatchUpdateScope.BatchUpdater.QueuePropertyAttributeAddition(LightGroupDefinition.Value.GroupDefinitionIndex, New OperationalAttribute(False, PropertyOperationState.CompletelyHidden))
+                            operationalAttributedBatchUpdateScope.BatchUpdater.QueuePropertyAttributeAddition(LightGroupDefinition.Value.GroupDefinitionIndex, New OperationalAttribute(False, PropertyOperationState.Hidden))
                         End If
                     Case Else
-                        operationalAttributedBatchUpdateScope.BatchUpdater.QueuePropertyAttributeAddition(LightGroupDefinition.Value.GroupDefinitionIndex, New OperationalAttribute(False, PropertyOperationState.CompletelyHidden))
+                        operationalAttributedBatchUpdateScope.BatchUpdater.QueuePropertyAttributeAddition(LightGroupDefinition.Value.GroupDefinitionIndex, New OperationalAttribute(False, PropertyOperationState.Hidden))
                 End Select
             End Using
         End Sub
@@ -288,10 +288,10 @@ Namespace Model.Configuration.IP.SmartSense.Default
                         If ShowSunblind.Value Then
                             operationalAttributedBatchUpdateScope.BatchUpdater.QueuePropertyAttributeAddition(SunblindGroupDefinition.Value.GroupDefinitionIndex, New OperationalAttribute(True))
                         Else
-                            operationalAttributedBatchUpdateScope.BatchUpdater.QueuePropertyAttributeAddition(SunblindGroupDefinition.Value.GroupDefinitionIndex, New OperationalAttribute(False, PropertyOperationState.CompletelyHidden))
+                            operationalAttributedBatchUpdateScope.BatchUpdater.QueuePropertyAttributeAddition(SunblindGroupDefinition.Value.GroupDefinitionIndex, New OperationalAttribute(False, PropertyOperationState.Hidden))
                         End If
                     Case Else
-                        operationalAttributedBatchUpdateScope.BatchUpdater.QueuePropertyAttributeAddition(SunblindGroupDefinition.Value.GroupDefinitionIndex, New OperationalAttribute(False, PropertyOperationState.CompletelyHidden))
+                        operationalAttributedBatchUpdateScope.BatchUpdater.QueuePropertyAttributeAddition(SunblindGroupDefinition.Value.GroupDefinitionIndex, New OperationalAttribute(False, PropertyOperationState.Hidden))
                 End Select
             End Using
         End Sub
@@ -306,10 +306,10 @@ Namespace Model.Configuration.IP.SmartSense.Default
                         If ShowCustomImage.Value Then
                             operationalAttributedBatchUpdateScope.BatchUpdater.QueuePropertyAttributeAddition(CustomImage.Value.CustomImageIndex, New OperationalAttribute(True))
                         Else
-                            operationalAttributedBatchUpdateScope.BatchUpdater.QueuePropertyAttributeAddition(CustomImage.Value.CustomImageIndex, New OperationalAttribute(False, PropertyOperationState.CompletelyHidden))
+                            operationalAttributedBatchUpdateScope.BatchUpdater.QueuePropertyAttributeAddition(CustomImage.Value.CustomImageIndex, New OperationalAttribute(False, PropertyOperationState.Hidden))
                         End If
                     Case Else
-                        operationalAttributedBatchUpdateScope.BatchUpdater.QueuePropertyAttributeAddition(CustomImage.Value.CustomImageIndex, New OperationalAttribute(False, PropertyOperationState.CompletelyHidden))
+                        operationalAttributedBatchUpdateScope.BatchUpdater.QueuePropertyAttributeAddition(CustomImage.Value.CustomImageIndex, New OperationalAttribute(False, PropertyOperationState.Hidden))
                 End Select
             End Using
         End Sub
@@ -324,10 +324,10 @@ Namespace Model.Configuration.IP.SmartSense.Default
                         If ShowLogo.Value Then
                             operationalAttributedBatchUpdateScope.BatchUpdater.QueuePropertyAttributeAddition(Logo.Value.CustomImageIndex, New OperationalAttribute(True))
                         Else
-                            operationalAttributedBatchUpdateScope.BatchUpdater.QueuePropertyAttributeAddition(Logo.Value.CustomImageIndex, New OperationalAttribute(False, PropertyOperationState.CompletelyHidden))
+                            operationalAttributedBatchUpdateScope.BatchUpdater.QueuePropertyAttributeAddition(Logo.Value.CustomImageIndex, New OperationalAttribute(False, PropertyOperationState.Hidden))
                         End If
                     Case Else
-                        operationalAttributedBatchUpdateScope.BatchUpdater.QueuePropertyAttributeAddition(Logo.Value.CustomImageIndex, New OperationalAttribute(False, PropertyOperationState.CompletelyHidden))
+                        operationalAttributedBatchUpdateScope.BatchUpdater.QueuePropertyAttributeAddition(Logo.Value.CustomImageIndex, New OperationalAttribute(False, PropertyOperationState.Hidden))
                 End Select
             End Using
         End Sub
