@@ -30,6 +30,16 @@ Namespace Configuration.IP.SmartSense
 
         <Description("4")>
         Four = 4
+        ''' <summary>
+        ''' Not decimal counts either: the value is left as it is, or shown in tenths or whole
+        ''' degrees Fahrenheit.
+        ''' </summary>
+        <Description("No action")>
+        NoAction = 8
+        <Description("0.1 F")>
+        TenthFahrenheit = 9
+        <Description("1 F")>
+        WholeFahrenheit = 10
 
     End Enum
 

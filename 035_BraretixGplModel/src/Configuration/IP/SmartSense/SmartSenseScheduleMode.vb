@@ -35,6 +35,28 @@ Namespace Configuration.IP.SmartSense
         SupportedSmartSenseCompilationScheduleType(SmartSenseCompilationScheduleType.Occupancy)>
         OccupancyHeatingSetpointsSchedule = 5
 
+        ''' <summary>
+        ''' The calendar schedules and the advanced (user-built) schedule.
+        ''' </summary>
+        <Description("Calendar schedule"),
+        SupportedSmartSenseCompilationScheduleType(SmartSenseCompilationScheduleType.Time)>
+        Calendar = 6
+
+        <Description("Occupancy setpoints calendar schedule"),
+        SupportedSmartSenseCompilationScheduleType(SmartSenseCompilationScheduleType.Occupancy)>
+        OccupancySetpointCalendar = 7
+
+        <Description("Date period occupancy setpoints calendar schedule"),
+        SupportedSmartSenseCompilationScheduleType(SmartSenseCompilationScheduleType.Occupancy)>
+        DatePeriodOccupancySetpointCalendar = 8
+
+        <Description("Weekly time and calendar occupancy setpoints schedule"),
+        SupportedSmartSenseCompilationScheduleType(SmartSenseCompilationScheduleType.Occupancy)>
+        WeeklyTimeAndCalendarOccupancySetpointCalendar = 9
+
+        <Description("Advanced schedule")>
+        Advanced = 10
+
     End Enum
 
 

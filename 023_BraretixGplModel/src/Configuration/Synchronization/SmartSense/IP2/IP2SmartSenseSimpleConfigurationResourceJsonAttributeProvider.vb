@@ -255,7 +255,7 @@ Namespace Configuration.Synchronization.SmartSense.IP2
             ' every other mode only the relative value is serialized. If the mode changes
             ' afterwards, these visibility flags do not follow until the attributes are collected
             ' again.
-            Dim useRangeLimits = resource.TemperatureSetpointLimitMode.Value = SmartSenseLimitMode.Range
+            Dim useRangeLimits = resource.TemperatureSetpointLimitMode.Value = SmartSenseLimitMode.Absolute
 
             ' As with CO2 and humidity, the temperature precision is never serialized.
             propertyAttributes.AddAttribute(resource.TemperaturePrecision, New [Shared].Properties.JsonVisibleAttribute(False))

@@ -24,6 +24,10 @@ Namespace Configuration.IP.SmartSense.Compilation
         ''' </summary>
         ''' <remarks></remarks>
         Occupancy
+        ''' <summary>
+        ''' Using a calendar (time) schedule.
+        ''' </summary>
+        Time
 
     End Enum
 

@@ -74,7 +74,7 @@ Namespace Model.Configuration.IP.SmartSense.Default
             MyBase.InitializeProperties()
 
             ' Measured value in the CO2 category, using the "CO2LevelValueTemplate" template.
-            Me.AddProperty(New GenericProperty(Of SmartSenseEntityValueHolder)(Me, "DisplayValue", New SmartSenseEntityValueHolder("CO2", SmartSenseValueType.MeasuredValue, SmartSenseCategory.CO2, False, "CO2LevelValueTemplate")))
+            Me.AddProperty(New GenericProperty(Of SmartSenseEntityValueHolder)(Me, "DisplayValue", New SmartSenseEntityValueHolder("CO2", SmartSenseValueType.Numeric, SmartSenseCategory.CO2Level, False, "CO2LevelValueTemplate")))
             Me.AddProperty(New GenericProperty(Of SmartSenseUnitMode)(Me, "UnitMode"))
             Me.AddProperty(New GenericProperty(Of SmartSenseUnit)(Me, "Units", New SmartSenseSingleUnit(EngineeringUnits.partsPerMillion)))
 

@@ -202,11 +202,11 @@ Namespace Model.Configuration.IP.SmartSense.Default
 					' range minimum and maximum.
 					thisAbsLimits.LimitEnable.Value.LowLimit.Value = True
 
-					thisAbsLimits.LowLimitType.Value = SmartSenseLimitType.Value
+					thisAbsLimits.LowLimitType.Value = SmartSenseLimitType.Static
 					thisAbsLimits.LowLimitStaticValue.Value = CDbl(fromResource.TemperatureSetpointLimitRangeMinValue.Value)
 
 					thisAbsLimits.LimitEnable.Value.HighLimit.Value = True
-					thisAbsLimits.HighLimitType.Value = SmartSenseLimitType.Value
+					thisAbsLimits.HighLimitType.Value = SmartSenseLimitType.Static
 					thisAbsLimits.HighLimitStaticValue.Value = CDbl(fromResource.TemperatureSetpointLimitRangeMaxValue.Value)
 
 				Case SmartSenseLimitMode.Relative
@@ -216,7 +216,7 @@ Namespace Model.Configuration.IP.SmartSense.Default
 					' value.
 					thisRelLimits.LimitEnable.Value = True
 
-					thisRelLimits.LimitType.Value = SmartSenseLimitType.Value
+					thisRelLimits.LimitType.Value = SmartSenseLimitType.Static
 					thisRelLimits.LimitStaticValue.Value = CDbl(fromResource.TemperatureSetpointLimitRelativeValue.Value)
 
 			End Select

@@ -90,7 +90,7 @@ Namespace Model.Configuration.IP.SmartSense.Default
             MyBase.InitializeProperties()
 
             ' The value holder defaults to an enumeration-type entity with category None.
-            Me.AddProperty(New GenericProperty(Of SmartSenseEntityValueHolder)(Me, "EnumerationValue", New SmartSenseEntityValueHolder("Enumeration", SmartSenseValueType.Enumeration, SmartSenseCategory.None, False, "UnspecifiedEnumerationValueTemplate")))
+            Me.AddProperty(New GenericProperty(Of SmartSenseEntityValueHolder)(Me, "EnumerationValue", New SmartSenseEntityValueHolder("Enumeration", SmartSenseValueType.Enumeration, SmartSenseCategory.Unspecified, False, "UnspecifiedEnumerationValueTemplate")))
             Me.AddProperty(New GenericProperty(Of SmartSenseEnumDisplayMode)(Me, "DisplayMode"))
             Me.AddProperty(New GenericProperty(Of Integer)(Me, "ImageSet"))
             Me.AddProperty(New GenericProperty(Of SmartSenseImageTextPosition)(Me, "TextPosition"))

@@ -87,7 +87,7 @@ Namespace Model.Configuration.IP.SmartSense.Default
             MyBase.InitializeProperties()
 
             ' Measured value in the Humidity category, using the "HumidityValueTemplate" template.
-            Me.AddProperty(New GenericProperty(Of SmartSenseEntityValueHolder)(Me, "DisplayValue", New SmartSenseEntityValueHolder("Humidity", SmartSenseValueType.MeasuredValue, SmartSenseCategory.Humidity, False, "HumidityValueTemplate")))
+            Me.AddProperty(New GenericProperty(Of SmartSenseEntityValueHolder)(Me, "DisplayValue", New SmartSenseEntityValueHolder("Humidity", SmartSenseValueType.Numeric, SmartSenseCategory.Humidity, False, "HumidityValueTemplate")))
             Me.AddProperty(New GenericProperty(Of Integer)(Me, "Precision"))
             Me.AddProperty(New GenericProperty(Of SmartSenseUnitMode)(Me, "UnitMode"))
             Me.AddProperty(New GenericProperty(Of SmartSenseUnit)(Me, "Units", New SmartSenseSingleUnit(EngineeringUnits.percent)))

@@ -67,7 +67,7 @@ Namespace Model.Configuration.IP.SmartSense.Default
         End Function
 
         Public Function GetTemperatureSetpointDefaultValue() As Single
-            If (Me.TemperatureSetpointLimitMode IsNot Nothing) AndAlso (Me.TemperatureSetpointLimitMode.Value = SmartSenseLimitMode.Range) Then
+            If (Me.TemperatureSetpointLimitMode IsNot Nothing) AndAlso (Me.TemperatureSetpointLimitMode.Value = SmartSenseLimitMode.Absolute) Then
                 If Me.TemperatureSetpointDefault IsNot Nothing Then
                     Return Me.TemperatureSetpointDefault.Value
                 End If
@@ -590,7 +590,7 @@ Namespace Model.Configuration.IP.SmartSense.Default
 
                 ' Any limit mode other than Range is treated as relative. The relative limit takes
                 ' the linked value's Maximum.
-                If Me.TemperatureSetpointLimitMode.Value = SmartSenseLimitMode.Range Then
+                If Me.TemperatureSetpointLimitMode.Value = SmartSenseLimitMode.Absolute Then
                     Me.UpdateTemperatureSetpointLimitRangeMinValue(value.Minimum.Value)
                     Me.UpdateTemperatureSetpointLimitRangeMaxValue(value.Maximum.Value)
                     Me.UpdateTemperatureSetpointDefaultValue(value.DefaultValue.Value)

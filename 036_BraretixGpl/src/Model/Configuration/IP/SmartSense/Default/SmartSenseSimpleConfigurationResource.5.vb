@@ -248,7 +248,7 @@ Namespace Model.Configuration.IP.SmartSense.Default
         Private Sub UpdateTemperatureSetpointDefaultValue(ByVal newValue As Double)
             ' The default is only clamped and stored in Range mode. In any other limit mode the
             ' new value is discarded and the property is left unchanged.
-            If (TemperatureSetpointLimitMode.Value = SmartSenseLimitMode.Range) Then
+            If (TemperatureSetpointLimitMode.Value = SmartSenseLimitMode.Absolute) Then
                 ' The lower limit is checked first, so if the minimum exceeds the maximum, the
                 ' minimum wins. With limits 18 and 26, an entry of 30 is stored as 26 and an entry
                 ' of 10 is stored as 18.
@@ -305,7 +305,7 @@ Namespace Model.Configuration.IP.SmartSense.Default
         ''' <param name="value">The numerical value of which to update the minimum.</param>
         Private Sub UpdateTemperatureSetpointValueMinimum(ByVal value As SmartSenseNumericValue)
             Dim newMinValue As Double
-            If (TemperatureSetpointLimitMode.Value = SmartSenseLimitMode.Range) Then
+            If (TemperatureSetpointLimitMode.Value = SmartSenseLimitMode.Absolute) Then
                 newMinValue = TemperatureSetpointLimitRangeMinValue.Value
             Else
                 ' In relative mode the value is an offset, and its bounds are symmetric around
@@ -333,7 +333,7 @@ Namespace Model.Configuration.IP.SmartSense.Default
         ''' <param name="value">The numerical value of which to update the maximum.</param>
         Private Sub UpdateTemperatureSetpointValueMaximum(ByVal value As SmartSenseNumericValue)
             Dim newMaxValue As Double
-            If (TemperatureSetpointLimitMode.Value = SmartSenseLimitMode.Range) Then
+            If (TemperatureSetpointLimitMode.Value = SmartSenseLimitMode.Absolute) Then
                 newMaxValue = TemperatureSetpointLimitRangeMaxValue.Value
             Else
                 ' This is the upper half of the symmetric relative bound, so a relative value of 3
@@ -395,7 +395,7 @@ Namespace Model.Configuration.IP.SmartSense.Default
         ''' <param name="value">The numerical value of which to update the minimum.</param>
         Private Sub UpdateTemperatureSetpointFeedbackValueMinimum(ByVal value As SmartSenseNumericValue)
             Dim newMinValue As Double
-            If (TemperatureSetpointLimitMode.Value = SmartSenseLimitMode.Range) Then
+            If (TemperatureSetpointLimitMode.Value = SmartSenseLimitMode.Absolute) Then
                 newMinValue = TemperatureSetpointLimitRangeMinValue.Value
             Else
                 ' The feedback value gets the same symmetric bounds as the setpoint value, for
@@ -417,7 +417,7 @@ Namespace Model.Configuration.IP.SmartSense.Default
         ''' <param name="value">The numerical value of which to update the maximum.</param>
         Private Sub UpdateTemperatureSetpointFeedbackValueMaximum(ByVal value As SmartSenseNumericValue)
             Dim newMaxValue As Double
-            If (TemperatureSetpointLimitMode.Value = SmartSenseLimitMode.Range) Then
+            If (TemperatureSetpointLimitMode.Value = SmartSenseLimitMode.Absolute) Then
                 newMaxValue = TemperatureSetpointLimitRangeMaxValue.Value
             Else
                 ' This mirrors UpdateTemperatureSetpointValueMaximum, so a relative value of 3
@@ -554,7 +554,7 @@ Namespace Model.Configuration.IP.SmartSense.Default
                         ' The default only gets a range while the setpoint is shown and the limit
                         ' mode is Range. With limits 18 and 26 the range is 18 to 26, and in every
                         ' other case the default has no range.
-                        If (ShowTemperatureSetpoint.Value AndAlso TemperatureSetpointLimitMode.Value = SmartSenseLimitMode.Range) Then
+                        If (ShowTemperatureSetpoint.Value AndAlso TemperatureSetpointLimitMode.Value = SmartSenseLimitMode.Absolute) Then
                             currentRange = New RangeAttribute(TemperatureSetpointLimitRangeMinValue.Value, TemperatureSetpointLimitRangeMaxValue.Value)
                             scope.BatchUpdater.QueuePropertyAttributeAddition(TemperatureSetpointDefault, currentRange)
                         End If

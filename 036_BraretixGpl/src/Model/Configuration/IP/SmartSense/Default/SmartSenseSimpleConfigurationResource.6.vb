@@ -256,7 +256,7 @@ Partial Public Class SmartSenseSimpleConfigurationResource
                         ' A shown setpoint makes the default operational only when the limit mode
                         ' is Range. Any other mode reports the current value of the limit mode as
                         ' the reason.
-                        If Me.TemperatureSetpointLimitMode.Value = SmartSenseLimitMode.Range Then
+                        If Me.TemperatureSetpointLimitMode.Value = SmartSenseLimitMode.Absolute Then
                             scope.BatchUpdater.QueuePropertyAttributeAddition(Me.TemperatureSetpointDefault, New OperationalAttribute(True))
                         Else
                             scope.BatchUpdater.QueuePropertyAttributeAddition(Me.TemperatureSetpointDefault, New OperationalAttribute(False, PropertyOperationState.Hidden))
@@ -266,7 +266,7 @@ Partial Public Class SmartSenseSimpleConfigurationResource
                         ' gives NotApplicableToTheCurrentConfiguration, and any other mode keeps
                         ' NotApplicableToTheCurrentValue, the same reason used when the setpoint
                         ' is shown.
-                        If Me.TemperatureSetpointLimitMode.Value = SmartSenseLimitMode.Range Then
+                        If Me.TemperatureSetpointLimitMode.Value = SmartSenseLimitMode.Absolute Then
                             scope.BatchUpdater.QueuePropertyAttributeAddition(Me.TemperatureSetpointDefault, New OperationalAttribute(False, PropertyOperationState.Hidden))
                         Else
                             scope.BatchUpdater.QueuePropertyAttributeAddition(Me.TemperatureSetpointDefault, New OperationalAttribute(False, PropertyOperationState.Hidden))
@@ -325,13 +325,13 @@ Partial Public Class SmartSenseSimpleConfigurationResource
             Select Case action
                 Case ConfigurationAction.Assign
                     If Me.ShowTemperatureSetpoint.Value Then
-                        If Me.TemperatureSetpointLimitMode.Value = SmartSenseLimitMode.Range Then
+                        If Me.TemperatureSetpointLimitMode.Value = SmartSenseLimitMode.Absolute Then
                             scope.BatchUpdater.QueuePropertyAttributeAddition(Me.TemperatureSetpointLimitRangeMinValue, New OperationalAttribute(True))
                         Else
                             scope.BatchUpdater.QueuePropertyAttributeAddition(Me.TemperatureSetpointLimitRangeMinValue, New OperationalAttribute(False, PropertyOperationState.Hidden))
                         End If
                     Else
-                        If Me.TemperatureSetpointLimitMode.Value = SmartSenseLimitMode.Range Then
+                        If Me.TemperatureSetpointLimitMode.Value = SmartSenseLimitMode.Absolute Then
                             scope.BatchUpdater.QueuePropertyAttributeAddition(Me.TemperatureSetpointLimitRangeMinValue, New OperationalAttribute(False, PropertyOperationState.Hidden))
                         Else
                             scope.BatchUpdater.QueuePropertyAttributeAddition(Me.TemperatureSetpointLimitRangeMinValue, New OperationalAttribute(False, PropertyOperationState.Hidden))
@@ -354,13 +354,13 @@ Partial Public Class SmartSenseSimpleConfigurationResource
             Select Case action
                 Case ConfigurationAction.Assign
                     If Me.ShowTemperatureSetpoint.Value Then
-                        If Me.TemperatureSetpointLimitMode.Value = SmartSenseLimitMode.Range Then
+                        If Me.TemperatureSetpointLimitMode.Value = SmartSenseLimitMode.Absolute Then
                             scope.BatchUpdater.QueuePropertyAttributeAddition(Me.TemperatureSetpointLimitRangeMaxValue, New OperationalAttribute(True))
                         Else
                             scope.BatchUpdater.QueuePropertyAttributeAddition(Me.TemperatureSetpointLimitRangeMaxValue, New OperationalAttribute(False, PropertyOperationState.Hidden))
                         End If
                     Else
-                        If Me.TemperatureSetpointLimitMode.Value = SmartSenseLimitMode.Range Then
+                        If Me.TemperatureSetpointLimitMode.Value = SmartSenseLimitMode.Absolute Then
                             scope.BatchUpdater.QueuePropertyAttributeAddition(Me.TemperatureSetpointLimitRangeMaxValue, New OperationalAttribute(False, PropertyOperationState.Hidden))
                         Else
                             scope.BatchUpdater.QueuePropertyAttributeAddition(Me.TemperatureSetpointLimitRangeMaxValue, New OperationalAttribute(False, PropertyOperationState.Hidden))

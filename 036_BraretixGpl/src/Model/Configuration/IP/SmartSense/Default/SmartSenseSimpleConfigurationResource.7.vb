@@ -111,7 +111,7 @@ Namespace Model.Configuration.IP.SmartSense.Default
             Using operationalAttributedBatchUpdateScope As PropertyAttributeBatchUpdateScope = PropertyAttributeBatchUpdateScope.Acquire(Me)
                 Select Case action
                     Case ConfigurationAction.Assign
-                        If FanSpeedMode.Value = SmartSenseFanSpeedMode.Levels Then
+                        If FanSpeedMode.Value = SmartSenseFanSpeedMode.Level Then
                             If ShowFanSpeed.Value Then
                                 operationalAttributedBatchUpdateScope.BatchUpdater.QueuePropertyAttributeAddition(FanSpeedLevelValue.Value.ValueIndex, New OperationalAttribute(True))
                             Else
@@ -133,7 +133,7 @@ Namespace Model.Configuration.IP.SmartSense.Default
             Using operationalAttributedBatchUpdateScope As PropertyAttributeBatchUpdateScope = PropertyAttributeBatchUpdateScope.Acquire(Me)
                 Select Case action
                     Case ConfigurationAction.Assign
-                        If FanSpeedMode.Value = SmartSenseFanSpeedMode.Levels Then
+                        If FanSpeedMode.Value = SmartSenseFanSpeedMode.Level Then
                             If ShowFanSpeed.Value Then
                                 operationalAttributedBatchUpdateScope.BatchUpdater.QueuePropertyAttributeAddition(FanSpeedLevelFeedbackValue.Value.ValueIndex, New OperationalAttribute(True))
                             Else

@@ -299,7 +299,7 @@ Namespace Model.Configuration.IP.SmartSense.Default
             Dim previousValueManagementEnabled = FanSpeedLevelValue.Value.ValueManagementEnabled.Value
             Dim previousAutoValueIndex = GetValueHolderAutoValueRegistrationInfosIndex(FanSpeedLevelValue.Value)
 
-            FanSpeedLevelValue.Value.ValueManagementEnabled.Value = ShowFanSpeed.Value AndAlso FanSpeedMode.Value = SmartSenseFanSpeedMode.Levels
+            FanSpeedLevelValue.Value.ValueManagementEnabled.Value = ShowFanSpeed.Value AndAlso FanSpeedMode.Value = SmartSenseFanSpeedMode.Level
 
             If previousValueManagementEnabled = FanSpeedLevelValue.Value.ValueManagementEnabled.Value Then Return
 
@@ -329,7 +329,7 @@ Namespace Model.Configuration.IP.SmartSense.Default
             Dim previousValueManagementEnabled = FanSpeedLevelFeedbackValue.Value.ValueManagementEnabled.Value
             Dim previousAutoValueIndex = GetValueHolderAutoValueRegistrationInfosIndex(FanSpeedLevelFeedbackValue.Value)
 
-            FanSpeedLevelFeedbackValue.Value.ValueManagementEnabled.Value = ShowFanSpeed.Value AndAlso FanSpeedMode.Value = SmartSenseFanSpeedMode.Levels
+            FanSpeedLevelFeedbackValue.Value.ValueManagementEnabled.Value = ShowFanSpeed.Value AndAlso FanSpeedMode.Value = SmartSenseFanSpeedMode.Level
 
             If previousValueManagementEnabled = FanSpeedLevelFeedbackValue.Value.ValueManagementEnabled.Value Then Return
 

@@ -176,7 +176,7 @@ Partial Public Class SmartSenseSimpleConfigurationResource
                                     ' In Range mode, minimum and maximum go to separate limits. In
                                     ' any other mode both write the same relative value, so the
                                     ' one changed last wins.
-                                    If TemperatureSetpointLimitMode.Value = SmartSenseLimitMode.Range Then
+                                    If TemperatureSetpointLimitMode.Value = SmartSenseLimitMode.Absolute Then
                                         UpdateTemperatureSetpointLimitRangeMinValue(temperatureValue.Minimum.Value)
                                     Else
                                         UpdateTemperatureSetpointLimitRelativeValue(temperatureValue.Minimum.Value)
@@ -184,7 +184,7 @@ Partial Public Class SmartSenseSimpleConfigurationResource
                                     Return
 
                                 Case e.Property Is temperatureValue.Maximum
-                                    If TemperatureSetpointLimitMode.Value = SmartSenseLimitMode.Range Then
+                                    If TemperatureSetpointLimitMode.Value = SmartSenseLimitMode.Absolute Then
                                         UpdateTemperatureSetpointLimitRangeMaxValue(temperatureValue.Maximum.Value)
                                     Else
                                         UpdateTemperatureSetpointLimitRelativeValue(temperatureValue.Maximum.Value)
@@ -194,7 +194,7 @@ Partial Public Class SmartSenseSimpleConfigurationResource
                                 Case e.Property Is temperatureValue.DefaultValue
                                     ' The default value is pushed back only in Range mode. In
                                     ' other modes the change is ignored here.
-                                    If TemperatureSetpointLimitMode.Value = SmartSenseLimitMode.Range Then
+                                    If TemperatureSetpointLimitMode.Value = SmartSenseLimitMode.Absolute Then
                                         UpdateTemperatureSetpointDefaultValue(temperatureValue.DefaultValue.Value)
                                     End If
                                     Return

@@ -112,7 +112,7 @@ Namespace Model.Configuration.IP.SmartSense.Default
 			MyBase.InitializeProperties()
 
 			Me.AddProperty(New GenericProperty(Of SmartSenseEntityValueHolder)(Me, "DisplayValue", New SmartSenseEntityValueHolder("Temperature", _
-					SmartSenseValueType.UnsignedInteger, SmartSenseCategory.TemperatureAcronym, False, "TemperatureMetricValueTemplate", _
+					SmartSenseValueType.Numeric, SmartSenseCategory.Temperature, False, "TemperatureMetricValueTemplate", _
 					"TemperatureUSValueTemplate")))
 
 
@@ -216,7 +216,7 @@ Namespace Model.Configuration.IP.SmartSense.Default
 
 				' Under AutoPrecision the increment list is empty, so Increment is made read-only.
 				' Otherwise it is editable.
-				If Precision.Value = SmartSensePrecision.AutoPrecision Then
+				If Precision.Value = SmartSensePrecision.Auto Then
 
 					Increment.AddAttribute(New CustomEnumProviderAttribute(Function() OnQuerySmartSenseComponentIncrement(), False))
 					Increment.AddAttribute(New OperationalAttribute(False, PropertyOperationState.ReadOnly))
@@ -272,7 +272,7 @@ Namespace Model.Configuration.IP.SmartSense.Default
 			Dim thisIncrValues As New List(Of PropertyEnumMember)()
 
 			' Returns an empty list under AutoPrecision.
-			If Precision.Value <> SmartSensePrecision.AutoPrecision Then
+			If Precision.Value <> SmartSensePrecision.Auto Then
 
 				For Each m As KeyValuePair(Of Integer, Double) In _IncrementSteps
 					If m.Value = 1 OrElse m.Value = 5 OrElse m.Value = 10 Then

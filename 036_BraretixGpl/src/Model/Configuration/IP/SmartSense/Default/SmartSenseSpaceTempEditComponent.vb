@@ -280,8 +280,8 @@ Namespace Model.Configuration.IP.SmartSense.Default
             MyBase.InitializeProperties()
 
             AddProperty(New GenericProperty(Of Boolean)(Me, "ShowTemperature"))
-            AddProperty(New GenericProperty(Of SmartSenseEntityValueHolder)(Me, "DisplayValue", New SmartSenseEntityValueHolder("Temperature", SmartSenseValueType.Integer, SmartSenseCategory.Temperature, False, "TemperatureMetricValueTemplate", "TemperatureUSValueTemplate")))
-            AddProperty(New GenericProperty(Of SmartSenseEntityValueHolder)(Me, "EditValue", New SmartSenseEntityValueHolder("Setpoint", SmartSenseValueType.Integer, SmartSenseCategory.Temperature, False, "TemperatureSetpointMetricValueTemplate", "TemperatureSetpointUSValueTemplate")))
+            AddProperty(New GenericProperty(Of SmartSenseEntityValueHolder)(Me, "DisplayValue", New SmartSenseEntityValueHolder("Temperature", SmartSenseValueType.Numeric, SmartSenseCategory.Temperature, False, "TemperatureMetricValueTemplate", "TemperatureUSValueTemplate")))
+            AddProperty(New GenericProperty(Of SmartSenseEntityValueHolder)(Me, "EditValue", New SmartSenseEntityValueHolder("Setpoint", SmartSenseValueType.Numeric, SmartSenseCategory.Temperature, False, "TemperatureSetpointMetricValueTemplate", "TemperatureSetpointUSValueTemplate")))
             AddProperty(New GenericProperty(Of Integer)(Me, "Precision"))
             AddProperty(New GenericProperty(Of SmartSenseUnitMode)(Me, "TemperatureUnitMode"))
             AddProperty(New GenericProperty(Of SmartSenseUnit)(Me, "TemperatureUnits", New SmartSenseDualUnit(Network.Data.Units.EngineeringUnits.DegreeFahrenheit, Network.Data.Units.EngineeringUnits.DegreeCelsius)))
@@ -298,18 +298,18 @@ Namespace Model.Configuration.IP.SmartSense.Default
 
             'extra value
             AddProperty(New GenericProperty(Of Boolean)(Me, "ShowHeatingCooling"))
-            AddProperty(New GenericProperty(Of SmartSenseEntityValueHolder)(Me, "HeatingCoolingValue", New SmartSenseEntityValueHolder("Heating/Cooling", SmartSenseValueType.Enum, SmartSenseCategory.HeatingCooling, False, "HeatingCoolingValueTemplate")))
+            AddProperty(New GenericProperty(Of SmartSenseEntityValueHolder)(Me, "HeatingCoolingValue", New SmartSenseEntityValueHolder("Heating/Cooling", SmartSenseValueType.Enumeration, SmartSenseCategory.HeatingCooling, False, "HeatingCoolingValueTemplate")))
 
             'humidity
             AddProperty(New GenericProperty(Of Boolean)(Me, "ShowHumidity"))
-            AddProperty(New GenericProperty(Of SmartSenseEntityValueHolder)(Me, "HumidityDisplayValue", New SmartSenseEntityValueHolder("Humidity", SmartSenseValueType.Integer, SmartSenseCategory.Humidity, False, "HumidityValueTemplate")))
+            AddProperty(New GenericProperty(Of SmartSenseEntityValueHolder)(Me, "HumidityDisplayValue", New SmartSenseEntityValueHolder("Humidity", SmartSenseValueType.Numeric, SmartSenseCategory.Humidity, False, "HumidityValueTemplate")))
             AddProperty(New GenericProperty(Of Integer)(Me, "HumidityPrecision"))
             AddProperty(New GenericProperty(Of SmartSenseUnitMode)(Me, "HumidityUnitMode"))
             AddProperty(New GenericProperty(Of SmartSenseUnit)(Me, "HumidityUnits", New SmartSenseSingleUnit(Network.Data.Units.EngineeringUnits.Percent)))
 
             'co2
             AddProperty(New GenericProperty(Of Boolean)(Me, "ShowCo2"))
-            AddProperty(New GenericProperty(Of SmartSenseEntityValueHolder)(Me, "Co2DisplayValue", New SmartSenseEntityValueHolder("CO2", SmartSenseValueType.Integer, SmartSenseCategory.Co2, False, "CO2LevelValueTemplate")))
+            AddProperty(New GenericProperty(Of SmartSenseEntityValueHolder)(Me, "Co2DisplayValue", New SmartSenseEntityValueHolder("CO2", SmartSenseValueType.Numeric, SmartSenseCategory.CO2Level, False, "CO2LevelValueTemplate")))
             AddProperty(New GenericProperty(Of Integer)(Me, "Co2Precision"))
             AddProperty(New GenericProperty(Of SmartSenseUnitMode)(Me, "Co2UnitMode"))
             AddProperty(New GenericProperty(Of SmartSenseUnit)(Me, "Co2Units", New SmartSenseSingleUnit(Network.Data.Units.EngineeringUnits.PartsPerMillion)))

@@ -435,7 +435,7 @@ Namespace Model.Configuration.IP.SmartSense.Compilation.Default
 			' Environmental sensors skip the view checks entirely.
 			Select Case modelType
 
-				Case SmartSenseModelType.EnvironmentalSensor
+				Case SmartSenseModelType.ECMultiSensorBLE
 					' Nothing to validate
 
 				Case Else
@@ -579,7 +579,7 @@ Namespace Model.Configuration.IP.SmartSense.Compilation.Default
 					' symmetric relative limits and the default. Any other mode checks no limits.
 					Select Case simpleConfig.TemperatureSetpointLimitMode.Value
 
-						Case SmartSenseLimitMode.Range
+						Case SmartSenseLimitMode.Absolute
 
 							' Make sure the temperature setpoint value range details matches the one of the temperature setpoint
 							If temperatureSetpointNumericValue.UseRange.Value _
@@ -611,7 +611,7 @@ Namespace Model.Configuration.IP.SmartSense.Compilation.Default
 						' In offset mode the limit is symmetric around zero. A relative value of 3
 						' requires Minimum -3 and Maximum 3 on the setpoint value, and the
 						' messages quote those numbers as text.
-						Case SmartSenseLimitMode.Offset
+						Case SmartSenseLimitMode.Relative
 
 							' Make sure the temperature setpoint value range details matches the one of the temperature setpoint
 							If temperatureSetpointNumericValue.UseRange.Value _
@@ -668,7 +668,7 @@ Namespace Model.Configuration.IP.SmartSense.Compilation.Default
 
 						Select Case simpleConfig.TemperatureSetpointLimitMode.Value
 
-							Case SmartSenseLimitMode.Range
+							Case SmartSenseLimitMode.Absolute
 
 								' Make sure the temperature setpoint feedback value range details matches the one of the temperature setpoint
 								If temperatureSetpointNumericValue.UseRange.Value _
@@ -696,7 +696,7 @@ Namespace Model.Configuration.IP.SmartSense.Compilation.Default
 
 							' Same symmetric rule as for the setpoint. A relative value of 2
 							' requires the feedback range to be -2 to 2.
-							Case SmartSenseLimitMode.Offset
+							Case SmartSenseLimitMode.Relative
 
 								' Make sure the temperature setpoint feedback value range details matches the one of the temperature setpoint
 								If temperatureSetpointNumericValue.UseRange.Value _
@@ -1334,7 +1334,7 @@ Namespace Model.Configuration.IP.SmartSense.Compilation.Default
 				If valueHolder.ValueManagementEnabled.Value Then
 
 					' Add the schedule occupancy setpoint value definitions
-					definitions.Add(New SmartSenseCompilationDefinition(String.Format("{0}.DataSource", definitionKeyBase), SmartSenseCompilationDefinitionDataSource.UserValue.ToString()))
+					definitions.Add(New SmartSenseCompilationDefinition(String.Format("{0}.DataSource", definitionKeyBase), SmartSenseCompilationDefinitionDataSource.UiValue.ToString()))
 					' The register index is looked up for the holder's current value in this
 					' module's value registers. DataSource and RegisterIndex are only written for
 					' managed setpoints, while Enabled is always written.

@@ -112,7 +112,7 @@ Namespace Model.Configuration.IP.SmartSense.Compilation.Default
             Dim body As SmartSenseLayoutPageViewer = ComponentManager.CreateComponent(Of SmartSenseLayoutPageViewer)
             ' The outer viewer uses NavigationMode None, while the main page body uses
             ' FlatNavigation. Only the inner viewer is set up for moving between pages.
-            body.NavigationMode.Value = SmartSenseLayoutPageViewerNavigationMode.None
+            body.NavigationMode.Value = SmartSenseLayoutPageViewerNavigationMode.Stacked
 
             Dim mainPage As SmartSenseLayoutComponent = BuildMainPage()
             Dim scenesPage As SmartSenseLayoutComponent = BuildScenesPage()
@@ -166,7 +166,7 @@ Namespace Model.Configuration.IP.SmartSense.Compilation.Default
 
         Public Function BuildMainPageBody() As SmartSenseLayoutComponent
             Dim body As SmartSenseLayoutPageViewer = ComponentManager.CreateComponent(Of SmartSenseLayoutPageViewer)
-            body.NavigationMode.Value = SmartSenseLayoutPageViewerNavigationMode.FlatNavigation
+            body.NavigationMode.Value = SmartSenseLayoutPageViewerNavigationMode.HorizontalSlide
 
             ' Rolling pages are added before edition pages. The viewer's child order is therefore
             ' all display components in configuration order, followed by all edit components in
@@ -256,14 +256,14 @@ Namespace Model.Configuration.IP.SmartSense.Compilation.Default
         Public Function BuildMainPageBodyTemperatureViewer(temperatureComponent As SmartSenseSpaceTempDisplayComponent) _
                                       As SmartSenseLayoutControl
             Dim tempViewer As SmartSenseGenericNumericViewer = ComponentManager.CreateComponent(Of SmartSenseGenericNumericViewer)
-            tempViewer.Alignment.Value = SmartSenseLayoutComponentAlignment.CenterCenter
+            tempViewer.Alignment.Value = SmartSenseLayoutComponentAlignment.MiddleCenter
             tempViewer.Name.Value = temperatureComponent.Name.Value
             tempViewer.Decimals.Value = temperatureComponent.Precision.Value
 
             ' In DualUnits mode, Units must hold a SmartSenseDualUnit, or the CType fails. In
             ' every other mode the viewer always gets Fahrenheit for US and Celsius for SI,
             ' whatever Units holds.
-            If temperatureComponent.UnitMode.Value = SmartSenseUnitMode.DualUnits Then
+            If temperatureComponent.UnitMode.Value = SmartSenseUnitMode.DualUnit Then
                 tempViewer.UsUnit.Value = CType(temperatureComponent.Units.Value, SmartSenseDualUnit).UsUnit.Value
                 tempViewer.SiUnit.Value = CType(temperatureComponent.Units.Value, SmartSenseDualUnit).SiUnit.Value
             Else
@@ -282,7 +282,7 @@ Namespace Model.Configuration.IP.SmartSense.Compilation.Default
         Public Function BuildMainPageBodyRelativeHumidityViewer(relativeHumidityComponent As SmartSenseRelativeHumidityDisplayComponent) _
                                       As SmartSenseLayoutControl
             Dim relativeHumidityViewer As SmartSenseGenericNumericViewer = ComponentManager.CreateComponent(Of SmartSenseGenericNumericViewer)
-            relativeHumidityViewer.Alignment.Value = SmartSenseLayoutComponentAlignment.CenterCenter
+            relativeHumidityViewer.Alignment.Value = SmartSenseLayoutComponentAlignment.MiddleCenter
             relativeHumidityViewer.Name.Value = relativeHumidityComponent.Name.Value
             relativeHumidityViewer.Decimals.Value = relativeHumidityComponent.Precision.Value
 
@@ -306,7 +306,7 @@ Namespace Model.Configuration.IP.SmartSense.Compilation.Default
         Public Function BuildMainPageBodyCO2LevelViewer(co2LevelComponent As SmartSenseCO2LevelDisplayComponent) _
                                       As SmartSenseLayoutControl
             Dim co2LevelViewer As SmartSenseGenericNumericViewer = ComponentManager.CreateComponent(Of SmartSenseGenericNumericViewer)
-            co2LevelViewer.Alignment.Value = SmartSenseLayoutComponentAlignment.CenterCenter
+            co2LevelViewer.Alignment.Value = SmartSenseLayoutComponentAlignment.MiddleCenter
             co2LevelViewer.Name.Value = co2LevelComponent.Name.Value
 
             ' This follows the same rule as humidity, with parts per million as the fallback. No
@@ -329,7 +329,7 @@ Namespace Model.Configuration.IP.SmartSense.Compilation.Default
         Public Function BuildMainPageBodyEnumerationViewer(enumerationComponent As SmartSenseEnumDisplayComponent) _
                                       As SmartSenseLayoutControl
             Dim enumerationViewer As SmartSenseGenericEnumerationViewer = ComponentManager.CreateComponent(Of SmartSenseGenericEnumerationViewer)
-            enumerationViewer.Alignment.Value = SmartSenseLayoutComponentAlignment.CenterCenter
+            enumerationViewer.Alignment.Value = SmartSenseLayoutComponentAlignment.MiddleCenter
             enumerationViewer.Name.Value = enumerationComponent.Name.Value
             enumerationViewer.BoundValue.Value = New SmartSenseLayoutValueReference(ModuleOutput.ValueRegisters.GetValueRegisterIndex(enumerationComponent.EnumerationValue.Value.GetValue()))
             enumerationViewer.DiplayMode.Value = enumerationComponent.DisplayMode.Value
@@ -389,7 +389,7 @@ Namespace Model.Configuration.IP.SmartSense.Compilation.Default
         Public Function BuildMainPageBodyTemperatureSetpointEditor(temperatureEditComponent As SmartSenseSpaceTempEditComponent) _
                                       As SmartSenseLayoutComponent
             Dim tempSetpointEditor As SmartSenseTemperatureSetpointEditor = ComponentManager.CreateComponent(Of SmartSenseTemperatureSetpointEditor)
-            tempSetpointEditor.Alignment.Value = SmartSenseLayoutComponentAlignment.CenterCenter
+            tempSetpointEditor.Alignment.Value = SmartSenseLayoutComponentAlignment.MiddleCenter
             tempSetpointEditor.Name.Value = temperatureEditComponent.Name.Value
             tempSetpointEditor.Decimals.Value = temperatureEditComponent.Precision.Value
             tempSetpointEditor.Increment.Value = temperatureEditComponent.Increment.Value

@@ -132,8 +132,8 @@ Namespace Model.Configuration.IP.SmartSense.Compilation.Default
          ' In Range mode these are absolute limits. In every other mode they are a symmetric
          ' offset around the setpoint. For example, a relative value of 3 or -3 gives a minimum of
          ' -3 and a maximum of 3.
-         globalConfig.TemperatureMinimumSetpoint.Value.Value = If(Me.SimpleConfig.TemperatureSetpointLimitMode.Value = SmartSenseLimitMode.Range, Me.SimpleConfig.TemperatureSetpointLimitRangeMinValue.Value, -1 * Math.Abs(Me.SimpleConfig.TemperatureSetpointLimitRelativeValue.Value))
-         globalConfig.TemperatureMaximumSetpoint.Value.Value = If(Me.SimpleConfig.TemperatureSetpointLimitMode.Value = SmartSenseLimitMode.Range, Me.SimpleConfig.TemperatureSetpointLimitRangeMaxValue.Value, Math.Abs(Me.SimpleConfig.TemperatureSetpointLimitRelativeValue.Value))
+         globalConfig.TemperatureMinimumSetpoint.Value.Value = If(Me.SimpleConfig.TemperatureSetpointLimitMode.Value = SmartSenseLimitMode.Absolute, Me.SimpleConfig.TemperatureSetpointLimitRangeMinValue.Value, -1 * Math.Abs(Me.SimpleConfig.TemperatureSetpointLimitRelativeValue.Value))
+         globalConfig.TemperatureMaximumSetpoint.Value.Value = If(Me.SimpleConfig.TemperatureSetpointLimitMode.Value = SmartSenseLimitMode.Absolute, Me.SimpleConfig.TemperatureSetpointLimitRangeMaxValue.Value, Math.Abs(Me.SimpleConfig.TemperatureSetpointLimitRelativeValue.Value))
          ' Step and display precision both come from the same increment, so changing the increment
          ' changes both.
          globalConfig.TemperatureSetpointStep.Value.Value = Me.SimpleConfig.GetTemperatureSetpointIncrementValue()
@@ -148,7 +148,7 @@ Namespace Model.Configuration.IP.SmartSense.Compilation.Default
          Select Case Me.SimpleConfig.FanSpeedMode.Value
             Case SmartSenseFanSpeedMode.OnOff
                globalConfig.FanStepCount.Value.Value = 1
-            Case SmartSenseFanSpeedMode.Levels
+            Case SmartSenseFanSpeedMode.Level
                globalConfig.FanStepCount.Value.Value = 3
             Case SmartSenseFanSpeedMode.Analog
                globalConfig.FanStepCount.Value.Value = 0
@@ -200,7 +200,7 @@ Namespace Model.Configuration.IP.SmartSense.Compilation.Default
                singleLightGroupConfiguration.DisplayName.ValueTag.Value = FormatLightGroupValueTag(index, "DisplayName")
                ' Capabilities is 1 only for OnOffValue light groups and 0 for every other light
                ' mode.
-               singleLightGroupConfiguration.Capabilities.Value.Value = If(singleLightGroup.LightMode.Value = SmartSenseLightMode.OnOffValue, 1, 0)
+               singleLightGroupConfiguration.Capabilities.Value.Value = If(singleLightGroup.LightMode.Value = SmartSenseLightMode.OnOff, 1, 0)
                singleLightGroupConfiguration.HasAuto.Value.Value = lightGroupsDefinition.SupportAutoMode.Value
                singleLightGroupConfiguration.Enabled.ValueTag.Value = FormatLightGroupValueTag(index, "Enabled")
                lightGroupsConfiguration.Groups.Elements.Value.Add(singleLightGroupConfiguration)
@@ -303,7 +303,7 @@ Namespace Model.Configuration.IP.SmartSense.Compilation.Default
                Case SmartSenseFanSpeedMode.OnOff
                   fanSpeedRegisterIndex = Me.ModuleOutput.ValueRegisters.GetValueRegisterIndex(Me.SimpleConfig.FanSpeedOnOffValue.Value.GetValue)
                   fanSpeedFeedbackRegisterIndex = Me.ModuleOutput.ValueRegisters.GetValueRegisterIndex(Me.SimpleConfig.FanSpeedOnOffFeedbackValue.Value.GetValue)
-               Case SmartSenseFanSpeedMode.Levels
+               Case SmartSenseFanSpeedMode.Level
                   fanSpeedRegisterIndex = Me.ModuleOutput.ValueRegisters.GetValueRegisterIndex(Me.SimpleConfig.FanSpeedLevelValue.Value.GetValue)
                   fanSpeedFeedbackRegisterIndex = Me.ModuleOutput.ValueRegisters.GetValueRegisterIndex(Me.SimpleConfig.FanSpeedLevelFeedbackValue.Value.GetValue)
                Case SmartSenseFanSpeedMode.Analog
@@ -703,9 +703,9 @@ Namespace Model.Configuration.IP.SmartSense.Compilation.Default
             globalSunblindMode = sunblindGroupDefinition.GetGlobalSunblindMode()
 
             Select Case globalSunblindMode
-               Case SmartSenseSunblindMode.Rotation90
+               Case SmartSenseSunblindMode.TranslationRotation90
                   result = SunblindRotationMode.Rotation90
-               Case SmartSenseSunblindMode.Rotation180
+               Case SmartSenseSunblindMode.TranslationRotation180
                   result = SunblindRotationMode.Rotation180
             End Select
          End If

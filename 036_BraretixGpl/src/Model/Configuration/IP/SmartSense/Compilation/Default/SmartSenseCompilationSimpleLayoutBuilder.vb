@@ -139,10 +139,10 @@ Namespace Model.Configuration.IP.SmartSense.Compilation.Default
             ' In Range mode the limits are absolute bounds. Otherwise they are a symmetric offset
             ' around the setpoint, and the sign of the configured value does not matter: a
             ' relative value of -3 or 3 gives limits of -3 and 3.
-            simpleLayout.Edit.Temperature.SetpointLowLimit.Value = If(SimpleConfig.TemperatureSetpointLimitMode.Value = SmartSenseLimitMode.Range, SimpleConfig.TemperatureSetpointLimitRangeMinValue.Value, -1 * Math.Abs(SimpleConfig.TemperatureSetpointLimitRelativeValue.Value))
+            simpleLayout.Edit.Temperature.SetpointLowLimit.Value = If(SimpleConfig.TemperatureSetpointLimitMode.Value = SmartSenseLimitMode.Absolute, SimpleConfig.TemperatureSetpointLimitRangeMinValue.Value, -1 * Math.Abs(SimpleConfig.TemperatureSetpointLimitRelativeValue.Value))
             ' Must use the same mode test as the low limit, so the two limits always come from the
             ' same source.
-            simpleLayout.Edit.Temperature.SetpointHighLimit.Value = If(SimpleConfig.TemperatureSetpointLimitMode.Value = SmartSenseLimitMode.Range, SimpleConfig.TemperatureSetpointLimitRangeMaxValue.Value, Math.Abs(SimpleConfig.TemperatureSetpointLimitRelativeValue.Value))
+            simpleLayout.Edit.Temperature.SetpointHighLimit.Value = If(SimpleConfig.TemperatureSetpointLimitMode.Value = SmartSenseLimitMode.Absolute, SimpleConfig.TemperatureSetpointLimitRangeMaxValue.Value, Math.Abs(SimpleConfig.TemperatureSetpointLimitRelativeValue.Value))
             simpleLayout.Edit.Temperature.SetpointIncrement.Value = SimpleConfig.GetTemperatureSetpointIncrementValue()
             simpleLayout.Edit.Temperature.SetpointShowAuto.Value = SimpleConfig.GetEffectiveTemperatureSetpointSupportAutoModeValue()
             simpleLayout.Edit.Fan.Visible.Value = SimpleConfig.ShowFanSpeed.Value
