@@ -208,7 +208,7 @@ Public Class DefaultSmartSenseBLEGlobalConfiguration
         Me.Data.Value.Add(New BLEBooleanValueElement("TemperatureSetpointHasAuto", 23, False))
         ' The schedule list writes its element count as a BitSet. The light group list uses the
         ' same setting.
-        Me.Data.Value.Add(New BLEListElement("ScheduleCollection", 24) With {.ElementsSizeBinaryRepresentation = BLEBinaryCollectionSizeRepresentation.BitSet})
+        Me.Data.Value.Add(New BLEListElement("ScheduleCollection", 24) With {.ElementsBinarySizeRepresentation = BLEBinaryCollectionSizeRepresentation.Small})
         Me.Data.Value.Add(New BLEUnsignedVariableIntValueElement("HVACModeFilter", 25, 0))
 
         ' Save runs only after every element has been added, so what it stores covers all fields.
@@ -325,7 +325,7 @@ Public Class DefaultSmartSenseBLELightGroupsConfiguration
 
         ' The light groups are held in a single list element, field 15 of this object's own data.
         ' Its count also uses the BitSet size form.
-        Me.Data.Value.Add(New BLEListElement("LightGroupCollection", 15) With {.ElementsSizeBinaryRepresentation = BLEBinaryCollectionSizeRepresentation.BitSet})
+        Me.Data.Value.Add(New BLEListElement("LightGroupCollection", 15) With {.ElementsBinarySizeRepresentation = BLEBinaryCollectionSizeRepresentation.Small})
 
         Me.Save()
     End Sub

@@ -84,7 +84,7 @@ Namespace Model.Configuration.IP.SmartSense.Default
       ' Values start as NaN, so any comparison with them is false until a real value is stored.
       Me.Data.Value.Add(New BLESingleFloatingPointValueElement("GlobalLightsIntensityFeedback", 0, Single.NaN))
       ' The light group list is set to write no element count in its binary form.
-      Me.Data.Value.Add(New BLEListElement("LightGroupCollection", 0) With {.ElementsSizeBinaryRepresentation = BLEBinaryCollectionSizeRepresentation.None})
+      Me.Data.Value.Add(New BLEListElement("LightGroupCollection", 0) With {.ElementsBinarySizeRepresentation = BLEBinaryCollectionSizeRepresentation.None})
 
       Me.Save()
     End Sub
@@ -152,7 +152,7 @@ Namespace Model.Configuration.IP.SmartSense.Default
       Me.Data.Value.Add(New BLESingleFloatingPointValueElement("GlobalBlindRotation", 0, Single.NaN))
       Me.Data.Value.Add(New BLESingleFloatingPointValueElement("GlobalBlindRotationFeedback", 0, Single.NaN))
       ' Like the light group list, this list is set to write no element count in its binary form.
-      Me.Data.Value.Add(New BLEListElement("BlindGroupCollection", 0) With {.ElementsSizeBinaryRepresentation = BLEBinaryCollectionSizeRepresentation.None})
+      Me.Data.Value.Add(New BLEListElement("BlindGroupCollection", 0) With {.ElementsBinarySizeRepresentation = BLEBinaryCollectionSizeRepresentation.None})
 
       Me.Save()
     End Sub

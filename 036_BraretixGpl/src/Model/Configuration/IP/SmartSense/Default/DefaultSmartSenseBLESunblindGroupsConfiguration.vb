@@ -33,7 +33,7 @@ Namespace Model.Configuration.IP.SmartSense.Default
             MyBase.InitializeProperties()
             ' The name here is the key the Groups getter depends on. The size representation is
             ' set to None when the element is created.
-            Me.Data.Value.Add(New BLEListElement("BlindGroupCollection", 16) With {.ElementsSizeBinaryRepresentation = BLEBinaryCollectionSizeRepresentation.None})
+            Me.Data.Value.Add(New BLEListElement("BlindGroupCollection", 16) With {.ElementsBinarySizeRepresentation = BLEBinaryCollectionSizeRepresentation.None})
             Save()
         End Sub
 

@@ -72,7 +72,7 @@ Namespace Model.Configuration.IP.SmartSense.Default
             Me.Data.Value.Add(
                 New BLEListElement("CustomActionCollection", 0) _
                     With {
-                        .ElementsSizeBinaryRepresentation = BLEBinaryCollectionSizeRepresentation.None
+                        .ElementsBinarySizeRepresentation = BLEBinaryCollectionSizeRepresentation.None
                     })
 
             Me.Save()

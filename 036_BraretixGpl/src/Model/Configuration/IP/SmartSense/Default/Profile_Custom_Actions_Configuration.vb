@@ -30,7 +30,7 @@ Namespace Model.Configuration.IP.SmartSense.Default
             Me.Data.Value.Add(
                 New BLEListElement("CustomActionCollection", 17) _
                     With {
-                        .ElementsSizeBinaryRepresentation = BLEBinaryCollectionSizeRepresentation.None
+                        .ElementsBinarySizeRepresentation = BLEBinaryCollectionSizeRepresentation.None
                     })
 
             Me.Save()

@@ -36,7 +36,7 @@ Namespace Model.Configuration.IP.SmartSense.Default
             Me.Properties.Add(New GenericProperty(Of Boolean)(Me, NameOf(ShowTemperature)))
 
             'TemperatureValue
-            Me.Properties.Add(New GenericProperty(Of SmartSenseEntityValueHolder)(Me, NameOf(TemperatureValue), New SmartSenseEntityValueHolder("Temperature", SmartSenseValueType.Numeric, SmartSenseCategory.Temperature, False, NameOf(TemperatureMetricValueTemplate), NameOf(TemperatureUSValueTemplate))))
+            Me.Properties.Add(New GenericProperty(Of SmartSenseEntityValueHolder)(Me, NameOf(TemperatureValue), New SmartSenseEntityValueHolder("Temperature", SmartSenseValueType.Numeric, SmartSenseCategory.Temperature, False, "TemperatureMetricValueTemplate", "TemperatureUSValueTemplate")))
 
             'TemperaturePrecision
             Me.Properties.Add(New GenericProperty(Of Integer)(Me, NameOf(TemperaturePrecision)))
@@ -66,13 +66,13 @@ Namespace Model.Configuration.IP.SmartSense.Default
             Me.Properties.Add(New GenericProperty(Of Integer)(Me, NameOf(TemperatureSetpointIncrement)))
 
             'TemperatureSetpointValue
-            Me.Properties.Add(New GenericProperty(Of SmartSenseEntityValueHolder)(Me, NameOf(TemperatureSetpointValue), New SmartSenseEntityValueHolder("Setpoint", SmartSenseValueType.Numeric, SmartSenseCategory.Temperature, False, NameOf(TemperatureSetpointMetricValueTemplate), NameOf(TemperatureSetpointUSValueTemplate))))
+            Me.Properties.Add(New GenericProperty(Of SmartSenseEntityValueHolder)(Me, NameOf(TemperatureSetpointValue), New SmartSenseEntityValueHolder("Setpoint", SmartSenseValueType.Numeric, SmartSenseCategory.Temperature, False, "TemperatureSetpointMetricValueTemplate", "TemperatureSetpointUSValueTemplate")))
 
             'TemperatureSetpointFeedbackValue
-            Me.Properties.Add(New GenericProperty(Of SmartSenseEntityValueHolder)(Me, NameOf(TemperatureSetpointFeedbackValue), New SmartSenseEntityValueHolder("Setpoint", SmartSenseValueType.Numeric, SmartSenseCategory.Temperature, False, NameOf(TemperatureSetpointFeedbackMetricValueTemplate), NameOf(TemperatureSetpointFeedbackUSValueTemplate))))
+            Me.Properties.Add(New GenericProperty(Of SmartSenseEntityValueHolder)(Me, NameOf(TemperatureSetpointFeedbackValue), New SmartSenseEntityValueHolder("Setpoint", SmartSenseValueType.Numeric, SmartSenseCategory.Temperature, False, "TemperatureSetpointFeedbackMetricValueTemplate", "TemperatureSetpointFeedbackUSValueTemplate")))
 
             'HeatingCoolingValue
-            Me.Properties.Add(New GenericProperty(Of SmartSenseEntityValueHolder)(Me, NameOf(HeatingCoolingValue), New SmartSenseEntityValueHolder("Heating/Cooling", SmartSenseValueType.Numeric, SmartSenseCategory.HeatingCooling, False, NameOf(HeatingCoolingValueTemplate))))
+            Me.Properties.Add(New GenericProperty(Of SmartSenseEntityValueHolder)(Me, NameOf(HeatingCoolingValue), New SmartSenseEntityValueHolder("Heating/Cooling", SmartSenseValueType.Numeric, SmartSenseCategory.HeatingCooling, False, "HeatingCoolingValueTemplate")))
 
             'ShowFanSpeed
             Me.Properties.Add(New GenericProperty(Of Boolean)(Me, NameOf(ShowFanSpeed)))
@@ -84,22 +84,22 @@ Namespace Model.Configuration.IP.SmartSense.Default
             Me.Properties.Add(New GenericProperty(Of SmartSenseFanSpeedMode)(Me, NameOf(FanSpeedMode)))
 
             'FanSpeedOnOffValue
-            Me.Properties.Add(New GenericProperty(Of SmartSenseEntityValueHolder)(Me, NameOf(FanSpeedOnOffValue), New SmartSenseEntityValueHolder("Fan Speed", SmartSenseValueType.Numeric, SmartSenseCategory.FanSpeed, False, NameOf(FanSpeedOnOffValueTemplate))))
+            Me.Properties.Add(New GenericProperty(Of SmartSenseEntityValueHolder)(Me, NameOf(FanSpeedOnOffValue), New SmartSenseEntityValueHolder("Fan Speed", SmartSenseValueType.Numeric, SmartSenseCategory.FanSpeed, False, "FanSpeedOnOffValueTemplate")))
 
             'FanSpeedOnOffFeedbackValue
-            Me.Properties.Add(New GenericProperty(Of SmartSenseEntityValueHolder)(Me, NameOf(FanSpeedOnOffFeedbackValue), New SmartSenseEntityValueHolder("Fan Speed", SmartSenseValueType.Numeric, SmartSenseCategory.FanSpeed, False, NameOf(FanSpeedOnOffFeedbackValueTemplate))))
+            Me.Properties.Add(New GenericProperty(Of SmartSenseEntityValueHolder)(Me, NameOf(FanSpeedOnOffFeedbackValue), New SmartSenseEntityValueHolder("Fan Speed", SmartSenseValueType.Numeric, SmartSenseCategory.FanSpeed, False, "FanSpeedOnOffFeedbackValueTemplate")))
 
             'FanSpeedLevelValue
-            Me.Properties.Add(New GenericProperty(Of SmartSenseEntityValueHolder)(Me, NameOf(FanSpeedLevelValue), New SmartSenseEntityValueHolder("Fan Speed", SmartSenseValueType.Numeric, SmartSenseCategory.FanSpeed, False, NameOf(FanSpeedLevelValueTemplate))))
+            Me.Properties.Add(New GenericProperty(Of SmartSenseEntityValueHolder)(Me, NameOf(FanSpeedLevelValue), New SmartSenseEntityValueHolder("Fan Speed", SmartSenseValueType.Numeric, SmartSenseCategory.FanSpeed, False, "FanSpeedLevelValueTemplate")))
 
             'FanSpeedLevelFeedbackValue
-            Me.Properties.Add(New GenericProperty(Of SmartSenseEntityValueHolder)(Me, NameOf(FanSpeedLevelFeedbackValue), New SmartSenseEntityValueHolder("Fan Speed", SmartSenseValueType.Numeric, SmartSenseCategory.FanSpeed, False, NameOf(FanSpeedLevelFeedbackValueTemplate))))
+            Me.Properties.Add(New GenericProperty(Of SmartSenseEntityValueHolder)(Me, NameOf(FanSpeedLevelFeedbackValue), New SmartSenseEntityValueHolder("Fan Speed", SmartSenseValueType.Numeric, SmartSenseCategory.FanSpeed, False, "FanSpeedLevelFeedbackValueTemplate")))
 
             'FanSpeedAnalogValue
-            Me.Properties.Add(New GenericProperty(Of SmartSenseEntityValueHolder)(Me, NameOf(FanSpeedAnalogValue), New SmartSenseEntityValueHolder("Fan Speed", SmartSenseValueType.Numeric, SmartSenseCategory.FanSpeed, False, NameOf(FanSpeedAnalogValueTemplate))))
+            Me.Properties.Add(New GenericProperty(Of SmartSenseEntityValueHolder)(Me, NameOf(FanSpeedAnalogValue), New SmartSenseEntityValueHolder("Fan Speed", SmartSenseValueType.Numeric, SmartSenseCategory.FanSpeed, False, "FanSpeedAnalogValueTemplate")))
 
             'FanSpeedAnalogFeedbackValue
-            Me.Properties.Add(New GenericProperty(Of SmartSenseEntityValueHolder)(Me, NameOf(FanSpeedAnalogFeedbackValue), New SmartSenseEntityValueHolder("Fan Speed", SmartSenseValueType.Numeric, SmartSenseCategory.FanSpeed, False, NameOf(FanSpeedAnalogFeedbackValueTemplate))))
+            Me.Properties.Add(New GenericProperty(Of SmartSenseEntityValueHolder)(Me, NameOf(FanSpeedAnalogFeedbackValue), New SmartSenseEntityValueHolder("Fan Speed", SmartSenseValueType.Numeric, SmartSenseCategory.FanSpeed, False, "FanSpeedAnalogFeedbackValueTemplate")))
 
             'ShowHvacMode
             Me.Properties.Add(New GenericProperty(Of Boolean)(Me, NameOf(ShowHvacMode)))
@@ -108,7 +108,7 @@ Namespace Model.Configuration.IP.SmartSense.Default
             Me.Properties.Add(New GenericProperty(Of Boolean)(Me, NameOf(HvacModeSupportEcoMode)))
 
             'HvacModeValue
-            Me.Properties.Add(New GenericProperty(Of SmartSenseEntityValueHolder)(Me, NameOf(HvacModeValue), New SmartSenseEntityValueHolder("HVAC Mode", SmartSenseValueType.Numeric, SmartSenseCategory.Hvac, False, NameOf(HvacModeValueTemplate))))
+            Me.Properties.Add(New GenericProperty(Of SmartSenseEntityValueHolder)(Me, NameOf(HvacModeValue), New SmartSenseEntityValueHolder("HVAC Mode", SmartSenseValueType.Numeric, SmartSenseCategory.Hvac, False, "HvacModeValueTemplate")))
 
             'ShowSunblind
             Me.Properties.Add(New GenericProperty(Of Boolean)(Me, NameOf(ShowSunblind)))
@@ -129,7 +129,7 @@ Namespace Model.Configuration.IP.SmartSense.Default
             Me.Properties.Add(New GenericProperty(Of Boolean)(Me, NameOf(ShowHumidity)))
 
             'HumidityValue
-            Me.Properties.Add(New GenericProperty(Of SmartSenseEntityValueHolder)(Me, NameOf(HumidityValue), New SmartSenseEntityValueHolder("Humidity", SmartSenseValueType.Numeric, SmartSenseCategory.Humidity, False, NameOf(HumidityValueTemplate))))
+            Me.Properties.Add(New GenericProperty(Of SmartSenseEntityValueHolder)(Me, NameOf(HumidityValue), New SmartSenseEntityValueHolder("Humidity", SmartSenseValueType.Numeric, SmartSenseCategory.Humidity, False, "HumidityValueTemplate")))
 
             'HumidityPrecision
             Me.Properties.Add(New GenericProperty(Of Integer)(Me, NameOf(HumidityPrecision)))
@@ -138,7 +138,7 @@ Namespace Model.Configuration.IP.SmartSense.Default
             Me.Properties.Add(New GenericProperty(Of Boolean)(Me, NameOf(ShowCo2)))
 
             'Co2Value
-            Me.Properties.Add(New GenericProperty(Of SmartSenseEntityValueHolder)(Me, NameOf(Co2Value), New SmartSenseEntityValueHolder("CO2", SmartSenseValueType.Numeric, SmartSenseCategory.CO2Level, False, NameOf(CO2LevelValueTemplate))))
+            Me.Properties.Add(New GenericProperty(Of SmartSenseEntityValueHolder)(Me, NameOf(Co2Value), New SmartSenseEntityValueHolder("CO2", SmartSenseValueType.Numeric, SmartSenseCategory.CO2Level, False, "CO2LevelValueTemplate")))
 
             'Co2Precision
             Me.Properties.Add(New GenericProperty(Of Integer)(Me, NameOf(Co2Precision)))
@@ -171,13 +171,13 @@ Namespace Model.Configuration.IP.SmartSense.Default
             Me.Properties.Add(New GenericProperty(Of Boolean)(Me, NameOf(ShowEcoVue)))
 
             'EcoVueValue
-            Me.Properties.Add(New GenericProperty(Of SmartSenseEntityValueHolder)(Me, NameOf(EcoVueValue), New SmartSenseEntityValueHolder("Eco-Vue", SmartSenseValueType.Numeric, SmartSenseCategory.EcoVue, False, NameOf(EcoVueValueTemplate))))
+            Me.Properties.Add(New GenericProperty(Of SmartSenseEntityValueHolder)(Me, NameOf(EcoVueValue), New SmartSenseEntityValueHolder("Eco-Vue", SmartSenseValueType.Numeric, SmartSenseCategory.EcoVue, False, "EcoVueValueTemplate")))
 
             'ShowOccupancy
             Me.Properties.Add(New GenericProperty(Of Boolean)(Me, NameOf(ShowOccupancy)))
 
             'OccupancyValue
-            Me.Properties.Add(New GenericProperty(Of SmartSenseEntityValueHolder)(Me, NameOf(OccupancyValue), New SmartSenseEntityValueHolder("Occupancy", SmartSenseValueType.Numeric, SmartSenseCategory.Occupancy, False, NameOf(OccupancyValueTemplate))))
+            Me.Properties.Add(New GenericProperty(Of SmartSenseEntityValueHolder)(Me, NameOf(OccupancyValue), New SmartSenseEntityValueHolder("Occupancy", SmartSenseValueType.Numeric, SmartSenseCategory.Occupancy, False, "OccupancyValueTemplate")))
 
             'ShowLogo
             Me.Properties.Add(New GenericProperty(Of Boolean)(Me, NameOf(ShowLogo)))
