@@ -24,6 +24,15 @@ Public Class SmartSenseCustomImageCollection
         MyBase.New(info, context)
     End Sub 'New
 
+    ''' <summary>
+    ''' The image of the given name (the built-in images are looked up so), Nothing when none.
+    ''' </summary>
+    Default Public Overloads ReadOnly Property Item(ByVal name As String) As SmartSenseCustomImage
+        Get
+            Return Me.FirstOrDefault(Function(image) String.Equals(image.Name.Value, name))
+        End Get
+    End Property
+
 End Class 'SmartSenseCustomImageCollection
 '* ======================================================================= *'
 '* ======================================================================= *'

@@ -208,7 +208,7 @@ Partial Public Class SmartSenseSimpleConfigurationResource
                         ' auto mode setting.
                         If fanSpeedAnalogValue IsNot Nothing _
                             AndAlso fanSpeedAnalogValue.ValueUsers.Count = 1 _
-                            AndAlso fanSpeedAnalogValue.ValueUsers(0) Is FanSpeedAnalogValue.Value _
+                            AndAlso fanSpeedAnalogValue.ValueUsers(0) Is Me.FanSpeedAnalogValue.Value _
                             AndAlso e.Property Is fanSpeedAnalogValue.SupportNullValue Then
                             UpdateFanSpeedSupportAutoModeValue(fanSpeedAnalogValue.SupportNullValue.Value)
                         End If
