@@ -68,7 +68,7 @@ Namespace Compatibility.SmartSense.IP2
                         ' For object resource data sources the stored type name goes through the
                         ' platform's inherited type surrogates; when none is found the existing
                         ' name is set again.
-                        If newValue.DataSourceType.Value = SmartSenseValueDataSourceType.ObjectResource Then
+                        If newValue.DataSourceType.Value = SmartSenseValueDataSourceType.Resource Then
                             Dim dataSource As SmartSenseValueDataSourceResource = CType(newValue.DataSource.Value, SmartSenseValueDataSourceResource)
                             Dim resourceTypeSurrogate As Type = Platforms.Platform.ResolveInheritedTypeSurrogate(platform, dataSource.ResourceTypeFullName)
                             If resourceTypeSurrogate IsNot Nothing Then

@@ -298,7 +298,7 @@ Namespace Configuration.IP2.SmartSense
 
                 ' Only BACnet-sourced values get bindings.
                 values =
-                    ValueManager.Values.Where(Function(v) v.DataSourceType.Value = SmartSenseValueDataSourceType.Bacnet).ToList()
+                    ValueManager.Values.Where(Function(v) v.DataSourceType.Value = SmartSenseValueDataSourceType.Resource).ToList()
 
                 For Each value As SmartSenseValue In values
                     RegisterBacnetSmartSenseValueBinding(value)
@@ -375,7 +375,7 @@ Namespace Configuration.IP2.SmartSense
 
             ' Without a factory provider, the initial sync runs from the global value (B) to the
             ' BACnet object (A).
-            Return BindingSynchronizationDirection.BToA
+            Return BindingSynchronizationDirection.FromBToA
         End Function
 
         Private Function GetResourceBindingPath(resource As IIP2BindingUriProvider) As String
@@ -403,7 +403,7 @@ Namespace Configuration.IP2.SmartSense
             If factoryInfoProvider IsNot Nothing Then
                 ' Both directions are requested relative to ElementA when a factory provider
                 ' exists.
-                Return factoryInfoProvider.GetBindingSynchronization(BindingEndpoint.ElementA, BindingSynchronizationDirection.AToB)
+                Return factoryInfoProvider.GetBindingSynchronization(BindingEndpoint.ElementA, BindingSynchronizationDirection.FromAToB)
             End If
 
             Dim trigger = New BindingSynchronizationOnChangeTrigger
@@ -422,7 +422,7 @@ Namespace Configuration.IP2.SmartSense
             Dim factoryInfoProvider As IIP2BindingFactoryInfoProvider = TryCast(resource, IIP2BindingFactoryInfoProvider)
 
             If factoryInfoProvider IsNot Nothing Then
-                Return factoryInfoProvider.GetBindingSynchronization(BindingEndpoint.ElementA, BindingSynchronizationDirection.BToA)
+                Return factoryInfoProvider.GetBindingSynchronization(BindingEndpoint.ElementA, BindingSynchronizationDirection.FromBToA)
             End If
 
             Dim trigger = New BindingSynchronizationOnChangeTrigger

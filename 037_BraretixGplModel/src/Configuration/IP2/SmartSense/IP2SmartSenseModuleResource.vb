@@ -218,7 +218,7 @@ Namespace Configuration.IP2.SmartSense
         Private Function ProvideRuntimeObjects() As IP2RuntimeObjectCollection Implements IIP2RuntimeObjectsProvider.ProvideRuntimeObjects
             Return New IP2RuntimeObjectCollection _
             (
-                {Me.CreateRuntimeObjectFromRequest(IP2RuntimeObjectType.SmartSenseObject, "Write")}
+                {Me.CreateRuntimeObjectFromRequest(IP2RuntimeObjectType.SmartSense, "Write")}
             )
         End Function
 

@@ -241,7 +241,7 @@ Namespace Configuration.IP2.SmartSense
             MyBase.NotifyRelationAdded(relation)
 
             'Resource added to a module => Update the objects
-            If (TypeOf relation.FromResource Is IP2SmartSenseModuleResource AndAlso relation.Type = ResourceRelationshipType.Folder) Then
+            If (TypeOf relation.FromResource Is IP2SmartSenseModuleResource AndAlso relation.Type = ResourceRelationshipType.SingleOwnership) Then
                 TryRefreshBinding(BacnetSmartSenseInputBindingName)
                 TryRefreshBinding(BacnetSmartSenseInputReliabilityBindingName)
             End If
@@ -316,8 +316,8 @@ Namespace Configuration.IP2.SmartSense
         Private Function GetFormatParameterObjectType() As String
             ' Only AnalogInput and BinaryInput are mapped. Any other type throws.
             Select Case Me.ObjectType
-                Case Bacnet.ObjectType.AnalogInput : Return "analog-inputs"
-                Case Bacnet.ObjectType.BinaryInput : Return "binary-inputs"
+                Case Network.Data.Bacnet.ObjectType.AnalogInput : Return "analog-inputs"
+                Case Network.Data.Bacnet.ObjectType.BinaryInput : Return "binary-inputs"
                 Case Else
                     Throw New InvalidOperationException($"Unsupported {NameOf(Me.ObjectType)}: {Me.ObjectType}")
             End Select
@@ -325,7 +325,7 @@ Namespace Configuration.IP2.SmartSense
 
         Private Function GetFormatParameterInputType() As String
             Select Case Me.InputType.Value
-                Case GplSmartSense.SmartSenseInputType.Temperature
+                Case GplSmartSense.SmartSenseInputType.SpaceTemp
                     Return "sensor-temperature"
                 Case GplSmartSense.SmartSenseInputType.Humidity
                     Return "sensor-humidity"
@@ -333,7 +333,7 @@ Namespace Configuration.IP2.SmartSense
                     Return "sensor-co2"
                 Case GplSmartSense.SmartSenseInputType.Motion
                     Return "sensor-motion"
-                Case GplSmartSense.SmartSenseInputType.Illuminance
+                Case GplSmartSense.SmartSenseInputType.LuxLevel
                     Return "sensor-illuminance"
                 Case Else
                     Throw New InvalidOperationException($"Unsupported {NameOf(Me.InputType)}: {Me.InputType.Value}")
@@ -377,7 +377,7 @@ Namespace Configuration.IP2.SmartSense
         ''' <param name="binding">The <see cref="ControlElementBinding"/> to setup.</param>
         Public Sub SetupBacnetSmartSenseInputBinding(binding As ControlElementBinding)
             'Setup the binding
-            binding.InitDirection.Value = BindingSynchronizationDirection.AtoB                  'Init from bacnet because BacnetSmartSenseInput has more value (OOS, Priority Array and Relinquish Default)
+            binding.InitDirection.Value = BindingSynchronizationDirection.FromAToB                  'Init from bacnet because BacnetSmartSenseInput has more value (OOS, Priority Array and Relinquish Default)
             ' ElementA is the BACnet side and ElementB is the SmartSense input, so AtoB makes the
             ' BACnet values win at initialization.
             binding.ElementA.Value = GetBacnetBindingPath()
@@ -439,7 +439,7 @@ Namespace Configuration.IP2.SmartSense
         ''' <param name="binding">The <see cref="PropertyBinding"/> to setup.</param>
         Public Sub SetupBacnetSmartSenseInputReliabilityBinding(binding As PropertyBinding)
             'Setup the binding
-            binding.InitDirection.Value = BindingSynchronizationDirection.AtoB
+            binding.InitDirection.Value = BindingSynchronizationDirection.FromAToB
             ' Reliability paths are derived from the value binding paths, so they follow any
             ' change to those paths.
             binding.ElementA.Value = GetBacnetReliabilityBindingPath()

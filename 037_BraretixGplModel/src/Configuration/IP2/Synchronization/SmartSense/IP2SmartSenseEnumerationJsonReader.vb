@@ -437,7 +437,7 @@ Namespace Configuration.IP2.Synchronization.SmartSense
           ' read twice.
           Return Not Me.m_ModelTypeWasRead
         Case prop Is Me.ObjectToRead.SensorTemperatureOffset
-          Return Me.ObjectToRead.SupportsInputType(SmartSenseInputType.Temperature)
+          Return Me.ObjectToRead.SupportsInputType(SmartSenseInputType.SpaceTemp)
         Case prop Is Me.ObjectToRead.SensorHumidityOffset
           Return Me.ObjectToRead.SupportsInputType(SmartSenseInputType.Humidity)
         Case prop Is Me.ObjectToRead.LuxOffset

@@ -49,7 +49,7 @@ Namespace Configuration.IP2.Synchronization.SmartSense
                     ' is omitted.
                     Return ObjectToWrite.SupportsInputType(SmartSenseInputType.Humidity)
                 Case prop Is ObjectToWrite.SensorTemperatureOffset
-                    Return ObjectToWrite.SupportsInputType(SmartSenseInputType.Temperature)
+                    Return ObjectToWrite.SupportsInputType(SmartSenseInputType.SpaceTemp)
                 Case prop Is ObjectToWrite.LuxOffset
                     Return ObjectToWrite.SupportsInputType(SmartSenseInputType.Light)
                 Case Else
