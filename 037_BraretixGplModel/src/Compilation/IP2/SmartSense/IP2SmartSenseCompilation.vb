@@ -26,7 +26,7 @@ Namespace Compilation.IP2.SmartSense
 			Dim block As IP2SmartSenseModule = CType(node.Block, Global.Braretix.Gpl.Model.Shapes.Blocks.IP2.SmartSense.IP2SmartSenseModule)
 
 			' If the module index fails verification, no code is emitted for this port.
-			If Not VerifyResourceIndex(compiler, block) Then
+			If Not IPCompilation.VerifyResourceIndex(compiler, block) Then
 				Return
 			End If
 
@@ -40,7 +40,7 @@ Namespace Compilation.IP2.SmartSense
 				Dim inputResource = CType(block.GetInputResourceFromPort(CType(port, Port)), IP2SmartSenseObjectResource)
 				Dim senseValue = block.GetValueFromPort(CType(port, Port))
 
-				If generationMode = InstructionGenerationMode.Write Then
+				If generationMode = InstructionGenerationMode.Set Then
 					' Cases are tested in order and only the first match emits code. When a port
 					' matches but its resource or value is Nothing, it falls through to later
 					' cases and may end up emitting nothing.
@@ -50,24 +50,24 @@ Namespace Compilation.IP2.SmartSense
 							' Reliability on the read side does the same.
 							Dim EncodedValue = EncodeModuleValueIdentifier(block.Index, 0)
 							compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, $"Push {EncodedValue} to specify the index of the SmartSense module (Shifted by 16 bits).", New IPDataParameter(EncodedValue)))
-							compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Write, $"Write the SmartSense Enable.", New LiteralParameter(269, 2)))
+							compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.WriteResourceProperty, $"Write the SmartSense Enable.", New LiteralParameter(269, 2)))
 
 
 						Case block.IsAlarmHighLimitInputPort(CType(port, Port)) AndAlso inputResource IsNot Nothing
 							compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, $"Push {inputResource.Index} to specify the index of the SmartSense input.", New IPDataParameter(inputResource.Index)))
-							compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Write, $"Write the Alarm high limit of the SmartSense Input", New LiteralParameter(298, 2)))
+							compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.WriteResourceProperty, $"Write the Alarm high limit of the SmartSense Input", New LiteralParameter(298, 2)))
 
 						Case block.IsAlarmLowLimitInputPort(CType(port, Port)) AndAlso inputResource IsNot Nothing
 							compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, $"Push {inputResource.Index} to specify the index of the SmartSense input.", New IPDataParameter(inputResource.Index)))
-							compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Write, $"Write the Alarm low limit of the SmartSense Input", New LiteralParameter(299, 2)))
+							compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.WriteResourceProperty, $"Write the Alarm low limit of the SmartSense Input", New LiteralParameter(299, 2)))
 
 						Case block.IsAlarmDeadbandInputPort(CType(port, Port)) AndAlso inputResource IsNot Nothing
 							compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, $"Push {inputResource.Index} to specify the index of the SmartSense input.", New IPDataParameter(inputResource.Index)))
-							compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Write, $"Write the Alarm deadband of the SmartSense Input", New LiteralParameter(300, 2)))
+							compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.WriteResourceProperty, $"Write the Alarm deadband of the SmartSense Input", New LiteralParameter(300, 2)))
 
 						Case block.IsAlarmInhibitInputPort(CType(port, Port)) AndAlso inputResource IsNot Nothing
 							compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, $"Push {inputResource.Index} to specify the index of the SmartSense input.", New IPDataParameter(inputResource.Index)))
-							compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Write, $"Writes the AlarmInhibit of the SmartSense Input", New LiteralParameter(265, 2)))
+							compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.WriteResourceProperty, $"Writes the AlarmInhibit of the SmartSense Input", New LiteralParameter(265, 2)))
 
 
 						' Value ports encode both the module index and the value's own index, so
@@ -75,7 +75,7 @@ Namespace Compilation.IP2.SmartSense
 						Case block.IsValueInputPort(CType(port, Port)) AndAlso senseValue IsNot Nothing
 							Dim encodedModuleValue = EncodeModuleValueIdentifier(block.Index, senseValue.Index)
 							compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, $"Push {encodedModuleValue} to specify the SmartSense module and value.", New IPDataParameter(encodedModuleValue)))
-							compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Write, $"Write the value of the SmartSense value.", New LiteralParameter(267, 2)))
+							compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.WriteResourceProperty, $"Write the value of the SmartSense value.", New LiteralParameter(267, 2)))
 
 						Case ReferenceEquals(port, block.ElevationInput)
 							' Elevation is written through the same value-write operand 267,
@@ -83,7 +83,7 @@ Namespace Compilation.IP2.SmartSense
 							' the port.
 							Dim encodedElevation = EncodeModuleValueIdentifier(block.Index, 8)
 							compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, $"Push {encodedElevation} to specify the SmartSense module and value.", New IPDataParameter(encodedElevation)))
-							compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Write, $"Write the value of the SmartSense value.", New LiteralParameter(267, 2)))
+							compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.WriteResourceProperty, $"Write the value of the SmartSense value.", New LiteralParameter(267, 2)))
 
 					End Select
 
@@ -91,53 +91,53 @@ Namespace Compilation.IP2.SmartSense
 					Select Case True
 						Case block.IsOutputPort(CType(port, Port)) AndAlso inputResource IsNot Nothing
 							compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, $"Push {inputResource.Index} to specify the index of the SmartSense input.", New IPDataParameter(inputResource.Index)))
-							compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Read, $"Read the value of the SmartSense Input.", New LiteralParameter(260, 2)))
+							compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.ReadResourceProperty, $"Read the value of the SmartSense Input.", New LiteralParameter(260, 2)))
 
 						Case block.IsReliabilityOutputPort(CType(port, Port)) AndAlso inputResource IsNot Nothing
 							compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, $"Push {inputResource.Index} to specify the index of the SmartSense input.", New IPDataParameter(inputResource.Index)))
-							compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Read, $"Read the Reliability of the SmartSense Input", New LiteralParameter(263, 2)))
+							compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.ReadResourceProperty, $"Read the Reliability of the SmartSense Input", New LiteralParameter(263, 2)))
 
 						Case block.IsOutOfServiceOutputPort(CType(port, Port)) AndAlso inputResource IsNot Nothing
 							compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, $"Push {inputResource.Index} to specify the index of the SmartSense input.", New IPDataParameter(inputResource.Index)))
 							' Status flags come back as one word. Shifting right by 3 and masking
 							' with 1 isolates bit 3; for example, flags 10 (binary 1010) become 1
 							' and flags 4 (binary 0100) become 0.
-							compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Read, $"Read the StatusFlags of the SmartSense Input", New LiteralParameter(261, 2)))
+							compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.ReadResourceProperty, $"Read the StatusFlags of the SmartSense Input", New LiteralParameter(261, 2)))
 							compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push 3 to specify the number of bits to shift.", New IPDataParameter(3)))
-							compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.ShiftRight, "Shift the flags to read the OutOfService"))
+							compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.BitShiftRight, "Shift the flags to read the OutOfService"))
 							compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push 1 to mask the bit.", New IPDataParameter(1)))
 							compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.And, "Mask the bit."))
 
 						Case block.IsFaultOutputPort(CType(port, Port)) AndAlso inputResource IsNot Nothing
 							compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, $"Push {inputResource.Index} to specify the index of the SmartSense input.", New IPDataParameter(inputResource.Index)))
-							compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Read, $"Read the StatusFlags of the SmartSense Input", New LiteralParameter(261, 2)))
+							compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.ReadResourceProperty, $"Read the StatusFlags of the SmartSense Input", New LiteralParameter(261, 2)))
 							' Same sequence as out-of-service, but for bit 1. For example, flags 2
 							' (binary 10) give 1.
 							compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push 1 to specify the number of bits to shift.", New IPDataParameter(1)))
-							compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.ShiftRight, "Shift the flags to read the Fault"))
+							compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.BitShiftRight, "Shift the flags to read the Fault"))
 							compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push 1 to mask the bit.", New IPDataParameter(1)))
 							compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.And, "Mask the bit."))
 
 						Case block.IsInAlarmOutputPort(CType(port, Port)) AndAlso inputResource IsNot Nothing
 							compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, $"Push {inputResource.Index} to specify the index of the SmartSense input.", New IPDataParameter(inputResource.Index)))
-							compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Read, $"Read the StatusFlags of the SmartSense Input", New LiteralParameter(261, 2)))
+							compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.ReadResourceProperty, $"Read the StatusFlags of the SmartSense Input", New LiteralParameter(261, 2)))
 							' A shift of 0 leaves the word unchanged, so only the mask takes
 							' effect and bit 0 is read. The shift keeps the three flag outputs on
 							' the same instruction pattern.
 							compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push 0 to specify the number of bits to shift.", New IPDataParameter(0)))
-							compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.ShiftRight, "Shift the flags to read the InAlarm"))
+							compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.BitShiftRight, "Shift the flags to read the InAlarm"))
 							compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push 1 to mask the bit.", New IPDataParameter(1)))
 							compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.And, "Mask the bit."))
 
 						Case block.IsValueOutputPort(CType(port, Port)) AndAlso senseValue IsNot Nothing
 							Dim encodedModuleValue = EncodeModuleValueIdentifier(block.Index, senseValue.Index)
 							compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, $"Push {encodedModuleValue} to specify the SmartSense module and value.", New IPDataParameter(encodedModuleValue)))
-							compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Read, $"Read the value of the SmartSense value", New LiteralParameter(267, 2)))
+							compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.ReadResourceProperty, $"Read the value of the SmartSense value", New LiteralParameter(267, 2)))
 
 						Case block.IsValueUpdateOutputPort(CType(port, Port)) AndAlso senseValue IsNot Nothing
 							Dim encodedModuleValue = EncodeModuleValueIdentifier(block.Index, senseValue.Index)
 							compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, $"Push {encodedModuleValue} to specify the SmartSense module and value.", New IPDataParameter(encodedModuleValue)))
-							compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Read, $"Read the Update of the SmartSense value", New LiteralParameter(268, 2)))
+							compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.ReadResourceProperty, $"Read the Update of the SmartSense value", New LiteralParameter(268, 2)))
 
 
 						' Module reliability uses operand 295 with a module-level identifier.
@@ -145,7 +145,7 @@ Namespace Compilation.IP2.SmartSense
 						Case ReferenceEquals(port, block.ReliabilityOutput)
 							Dim encodedReliability = EncodeModuleValueIdentifier(block.Index, 0)
 							compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, $"Push {encodedReliability} to specify the SmartSense module Number.", New IPDataParameter(encodedReliability)))
-							compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Read, $"Read the Reliability of the SmartSense module", New LiteralParameter(295, 2)))
+							compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.ReadResourceProperty, $"Read the Reliability of the SmartSense module", New LiteralParameter(295, 2)))
 
 						Case ReferenceEquals(port, block.NumberOutput)
 							' The module number is a constant, index plus one (index 0 gives 1,
