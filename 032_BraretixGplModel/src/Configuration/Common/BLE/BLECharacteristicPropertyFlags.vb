@@ -9,6 +9,7 @@ Namespace Configuration.Common.BLE
 		''' </summary>
 		None = &H0
 		Read = &H2
+		WriteWithoutResponse = &H4
 		Write = &H8
 		Notify = &H10
 	End Enum

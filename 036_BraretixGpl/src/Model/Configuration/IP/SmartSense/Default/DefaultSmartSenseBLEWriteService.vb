@@ -40,7 +40,7 @@ Namespace Model.Configuration.IP.SmartSense.Default
             Me.Characteristics.Value.Add(New DefaultSmartSenseBLEWriteCharacteristic("ResponselessRequest", 0))
             ' The flag is set after the Add because this property resolves through the collection.
             ' Writes without response get no acknowledgement.
-            Me.ResponselessRequest.PropertyFlags.Value = BLECharacteristicPropertyFlags.Write
+            Me.ResponselessRequest.PropertyFlags.Value = BLECharacteristicPropertyFlags.WriteWithoutResponse
             Save()
         End Sub
 
