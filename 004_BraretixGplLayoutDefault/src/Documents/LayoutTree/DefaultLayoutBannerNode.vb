@@ -48,7 +48,7 @@ Namespace Documents.LayoutTree
             If m_Image IsNot Nothing Then
                 ' The first extension of the image's own format, e.g. ".PNG" or ".JPG".
                 Dim extension As String = GetFilenameExtension(m_Image.RawFormat).Split(";"c)(0).ToLowerInvariant()
-                entries.Add(New FileEntry(Id.Value & extension, ImageToByteArray(m_Image)))
+                entries.Add(New DefaultLayoutTree.FileEntry(Id.Value & extension, ImageToByteArray(m_Image)))
             End If
             Return entries
         End Function
@@ -57,29 +57,5 @@ Namespace Documents.LayoutTree
             Dim entry As IDefaultLayoutFileEntry = fileEntries.FirstOrDefault(Function(e) Path.GetFileNameWithoutExtension(e.FilePath) = Id.Value)
             m_Image = If(entry Is Nothing, Nothing, Image.FromStream(New MemoryStream(entry.Data)))
         End Sub
-
-        Private Class FileEntry
-            Implements IDefaultLayoutFileEntry
-
-            Private ReadOnly m_FilePath As String
-            Private ReadOnly m_Data As Byte()
-
-            Public Sub New(filePath As String, data As Byte())
-                m_FilePath = filePath
-                m_Data = data
-            End Sub
-
-            Public ReadOnly Property FilePath As String Implements IDefaultLayoutFileEntry.FilePath
-                Get
-                    Return m_FilePath
-                End Get
-            End Property
-
-            Public ReadOnly Property Data As Byte() Implements IDefaultLayoutFileEntry.Data
-                Get
-                    Return m_Data
-                End Get
-            End Property
-        End Class
     End Class
 End Namespace

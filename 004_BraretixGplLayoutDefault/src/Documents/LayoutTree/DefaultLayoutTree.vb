@@ -64,7 +64,7 @@ Namespace Documents.LayoutTree
                              End Sub)
         End Sub
 
-        Private Class FileEntry
+        Friend Class FileEntry
             Implements IDefaultLayoutFileEntry
 
             Private ReadOnly m_FilePath As String
