@@ -4,7 +4,7 @@ Imports Braretix.Gpl.UI.UIPlatforms
 ''' <summary>The IP controller's device platform finds its UI platform (039) through 038's UIPlatformManager.</summary>
 Public Class UIPlatformManagerIPTests
 
-    <Fact(Skip:="IPUIPlatform waits in 039's Pending group on its resource tree manager (members missing in 010, 012, 032, 033)")>
+    <Fact>
     Public Sub IPDevicePlatformGetsTheIPUIPlatform()
         Assert.Equal("Braretix.Gpl.UI.UIPlatforms.IP.IPUIPlatform", UIPlatformManager.GetUIPlatformType(GetType(IPPlatform))?.FullName)
     End Sub
