@@ -41,7 +41,7 @@ Public Class IP2DynamicUINetworkValuePolicyValidationCustomizationHandler
     Public Overrides Sub Dispose()
         If Not IsDisposed Then
             ' Unregister handlers
-            For Each resource In m_RegisteredResources.ToList
+            For Each resource As IP2BacnetNetworkValueResource In m_RegisteredResources.ToList
                 ' Iterates a copy because UnregisterResourceHandlers removes from the set, which
                 ' would break enumerating the set itself.
                 UnregisterResourceHandlers(resource)
@@ -116,7 +116,7 @@ Public Class IP2DynamicUINetworkValuePolicyValidationCustomizationHandler
         RemoveHandler resource.Policy.ValueChanged, AddressOf OnResourcePropertyValueChanged
     End Sub
 
-    Private Sub OnResourcePropertyValueChanged(sender As Object, e As PropertyValueChangedEventArgs)
+    Private Sub OnResourcePropertyValueChanged(sender As Object, e As Braretix.Shared.Properties.PropertyValueChangedEventArgs)
         ' The changed property may sit inside Target, so the owning resource is found by walking
         ' up; events that did not alter the value are ignored.
         Dim resource = e.RootEvent.Property.NearestOwner(Of IP2BacnetNetworkValueResource)()
@@ -126,7 +126,7 @@ Public Class IP2DynamicUINetworkValuePolicyValidationCustomizationHandler
     End Sub
 
     Private Sub OnEvaluateChildErrors(sender As Object, e As EventArgs)
-        For Each resource In m_RegisteredResources.ToList
+        For Each resource As IP2BacnetNetworkValueResource In m_RegisteredResources.ToList
             CheckErrors(resource)
         Next
     End Sub
@@ -157,7 +157,7 @@ Public Class IP2DynamicUINetworkValuePolicyValidationCustomizationHandler
     Private Sub UpdatePropertyEditorCustomError(propertyEditor As PropertyEditor, customError As String)
         ' Messages appear only on enabled editors in View mode; any other editor stays cleared
         ' from the step before.
-        If propertyEditor Is Nothing OrElse Not propertyEditor.Enabled OrElse propertyEditor.DisplayMode <> PropertyEditorDisplayMode.View Then
+        If propertyEditor Is Nothing OrElse Not propertyEditor.Enabled OrElse propertyEditor.DisplayMode <> PropertyEditorDisplayMode.Standard Then
             Return
         End If
 

@@ -37,7 +37,7 @@ Namespace IP
             If Not IsDisposed Then
                 ' ToList takes a copy because UnregisterResourceHandlers removes items from the
                 ' set during this loop.
-                For Each resource In m_RegisteredResources.ToList()
+                For Each resource As IP2BacnetNetworkValueResource In m_RegisteredResources.ToList()
                     UnregisterResourceHandlers(resource)
                 Next
 
@@ -162,7 +162,7 @@ Namespace IP
         ''' When the control evaluates child errors, every registered resource is checked again.
         ''' </summary>
         Private Sub OnEvaluateChildErrors(sender As Object, e As EventArgs)
-            For Each resource In m_RegisteredResources.ToList()
+            For Each resource As IP2BacnetNetworkValueResource In m_RegisteredResources.ToList()
                 CheckErrors(resource)
             Next
         End Sub
@@ -203,7 +203,7 @@ Namespace IP
             ' editor stays cleared.
             If propertyEditor Is Nothing OrElse Not propertyEditor.Enabled OrElse
                propertyEditor.DisplayMode <>
-               PropertyEditorDisplayMode.ManualEdit Then
+               PropertyEditorDisplayMode.Standard Then
                 Return
             End If
 

@@ -42,7 +42,7 @@ Public Class IP2DynamicUINetworkValueTargetValidationCustomizationHandler
     Public Overrides Sub Dispose()
         If Not IsDisposed Then
             ' Unregister handlers
-            For Each resource In m_RegisteredResources.ToList
+            For Each resource As IP2BacnetNetworkValueResource In m_RegisteredResources.ToList
                 ' Iterates a copy because UnregisterResourceHandlers removes from the set, which
                 ' would break enumerating the set itself.
                 UnregisterResourceHandlers(resource)
@@ -121,7 +121,7 @@ Public Class IP2DynamicUINetworkValueTargetValidationCustomizationHandler
         RemoveHandler resource.DefaultValue.ValueChanged, AddressOf OnResourcePropertyValueChanged
     End Sub
 
-    Private Sub OnResourcePropertyValueChanged(sender As Object, e As PropertyValueChangedEventArgs)
+    Private Sub OnResourcePropertyValueChanged(sender As Object, e As Braretix.Shared.Properties.PropertyValueChangedEventArgs)
         Dim resource = e.RootEvent.Property.NearestOwner(Of IP2BacnetNetworkValueResource)()
         ' The changed property may sit inside Target, so the owning resource is found by walking
         ' up; events that did not alter the value are ignored.
@@ -131,7 +131,7 @@ Public Class IP2DynamicUINetworkValueTargetValidationCustomizationHandler
     End Sub
 
     Private Sub OnEvaluateChildErrors(sender As Object, e As EventArgs)
-        For Each resource In m_RegisteredResources.ToList
+        For Each resource As IP2BacnetNetworkValueResource In m_RegisteredResources.ToList
             CheckErrors(resource)
         Next
     End Sub
@@ -188,7 +188,7 @@ Public Class IP2DynamicUINetworkValueTargetValidationCustomizationHandler
     Private Sub UpdatePropertyEditorCustomError(propertyEditor As PropertyEditor, customError As String)
         ' Messages appear only on enabled editors in View mode; any other editor stays cleared
         ' from the step before.
-        If propertyEditor Is Nothing OrElse Not propertyEditor.Enabled OrElse propertyEditor.DisplayMode <> PropertyEditorDisplayMode.View Then
+        If propertyEditor Is Nothing OrElse Not propertyEditor.Enabled OrElse propertyEditor.DisplayMode <> PropertyEditorDisplayMode.Standard Then
             Return
         End If
 

@@ -174,7 +174,7 @@ Namespace IP
             ' editor stays cleared.
             If propertyEditor Is Nothing OrElse Not propertyEditor.Enabled OrElse
                propertyEditor.DisplayMode <>
-               PropertyEditorDisplayMode.ManualEdit Then
+               PropertyEditorDisplayMode.Standard Then
                 Return
             End If
 

@@ -137,7 +137,7 @@ Partial Public Class IP2ResourceConfigurationManager
    End Sub
    '
    Protected Overrides Sub SetupNotificationClassObject(displayableResource As DisplayableResource)
-      displayableResource.SupportsDelete = True
+      displayableResource.SupportsRemove = True
       displayableResource.SupportsChangeFormat = False
       '
       If displayableResource.SupportsSubObjects Then
@@ -150,7 +150,7 @@ Partial Public Class IP2ResourceConfigurationManager
    '
    Protected Overridable Sub SetupNetworkPolicyObject(displayableResource As DisplayableResource)
       Dim networkPolicy As IP2BacnetNetworkPolicyResource = displayableResource.Resource
-      displayableResource.SupportsDelete = True
+      displayableResource.SupportsRemove = True
       '
    End Sub
 #End Region
@@ -200,7 +200,7 @@ Partial Public Class IP2ResourceConfigurationManager
                ' Only relations where the policy is the target and a network value "Uses" it
                ' count. Other relation types or source resources never trigger the warning.
                For Each relation As ResourceRelationship In Me.Application.ProjectManager.Project.ResourceManager.GetRelationsAsTarget(netPolicy)
-                  If relation.Type = ResourceRelationshipType.ResourceRelationship_Uses AndAlso TypeOf relation.FromResource Is IP2BacnetNetworkValueResource Then
+                  If relation.Type = ResourceRelationshipType.Uses AndAlso TypeOf relation.FromResource Is IP2BacnetNetworkValueResource Then
                      Dim networkValue As IP2BacnetNetworkValueResource = relation.FromResource
                      ' Both lists are deduplicated, so a value using two policies, or a policy
                      ' used by two values, is named and counted once.
@@ -395,11 +395,11 @@ End Class
          End If
          '
          Dim nameColumnDefinition As New ObjectSelectionColumnDefinition(NameColumnKey) With {.Text = "Name", .PreferedWidth = 150, .SortComparer = New Global.Braretix.Shared.Tools.NumericTextComparer()}
-         nameColumnDefinition.BindingInfos.Add(New ObjectSelectionColumnMemberBindingInfo(MyBase.ImportHandler.ImportInfoType, NameOf(Global.Braretix.Shared.Identity.IIdentifiable.Name)))
+         nameColumnDefinition.BindingInfos.Add(New ObjectSelectionColumnMemberBindingInfo(MyBase.ImportHandler.ImportInfoType, NameOf(Global.Braretix.Shared.Identity.ISimpleIdentification.Name)))
          columnDefinitions.Add(nameColumnDefinition)
          '
          Dim descriptionColumnDefinition As New ObjectSelectionColumnDefinition(DescriptionColumnKey) With {.Text = "Description", .PreferedWidth = 150}
-         descriptionColumnDefinition.BindingInfos.Add(New ObjectSelectionColumnMemberBindingInfo(MyBase.ImportHandler.ImportInfoType, NameOf(Global.Braretix.Shared.Identity.IDescribableInfo.Description)))
+         descriptionColumnDefinition.BindingInfos.Add(New ObjectSelectionColumnMemberBindingInfo(MyBase.ImportHandler.ImportInfoType, NameOf(IResourceImportInfo.Description)))
          columnDefinitions.Add(descriptionColumnDefinition)
       End Sub
       '

@@ -154,7 +154,7 @@ Namespace IP2
 																	   AddressOf OnInternalVariableSetValueOnViewer,
 																	   AddressOf OnQueryInternalVariableSetValueOnViewer )
 
-			internalVariablesViewer.ColumnsCreationMode = DynamicResourceViewGridColumnsCreationMode.UserDefinedOnly
+			internalVariablesViewer.ColumnsCreationMode = DynamicResourceViewGridColumnsCreationMode.Custom
 			internalVariablesViewer.RefreshHandler = New IP2DynamicResourceViewGridControlVariableRefreshHandler()
 
 			' This resource, with index -1, is used only to supply the Persist property for the
