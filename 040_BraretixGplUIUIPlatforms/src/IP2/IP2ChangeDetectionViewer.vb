@@ -210,7 +210,7 @@ Namespace IP2
 
                     Dim title = "Changes"
 
-                    If Me.m_ChangeDetectionManager.DetectionState = ChangeDetectionState.Detecting Then
+                    If Me.m_ChangeDetectionManager.DetectionState = ChangeDetectionState.Working Then
                         ' The timer is restarted only when it is slower than 1 s. Restarting a
                         ' timer that already ticks every second on each refresh would keep pushing
                         ' back its next tick.
@@ -295,13 +295,13 @@ Namespace IP2
             ' result without it disables the tool for the whole selection.
             Dim canWriteSelection =
                 selection.Count <> 0 AndAlso
-                selection.All(Function(r) r.Change.Actions.Contains(ChangeSynchronizationAction.WriteDevice))
+                selection.All(Function(r) r.Change.Actions.Contains(ChangeSynchronizationAction.Write))
 
             ' Reading accepts a mix of ReadDevice and Import results, matching OnReadToolClicked,
             ' which picks the action per result.
             Dim canReadSelection =
                 selection.Count <> 0 AndAlso
-                selection.All(Function(r) r.Change.Actions.Contains(ChangeSynchronizationAction.ReadDevice) OrElse
+                selection.All(Function(r) r.Change.Actions.Contains(ChangeSynchronizationAction.Read) OrElse
                                           r.Change.Actions.Contains(ChangeSynchronizationAction.Import))
 
 
@@ -368,7 +368,7 @@ Namespace IP2
             ' WriteDevice request.
             For Each obj In Me.GetTreeSelectedObjects
                 Dim result = DirectCast(obj, ChangeDetectionResult)
-                Me.m_ChangeDetectionManager.RequestSynchronization(result.Identifier, ChangeSynchronizationAction.WriteDevice)
+                Me.m_ChangeDetectionManager.RequestSynchronization(result.Identifier, ChangeSynchronizationAction.Write)
             Next
         End Sub
 
@@ -412,7 +412,7 @@ Namespace IP2
                         If result.Change.Actions.Contains(ChangeSynchronizationAction.Import) Then
                             action = ChangeSynchronizationAction.Import
                         Else
-                            action = ChangeSynchronizationAction.ReadDevice
+                            action = ChangeSynchronizationAction.Read
                         End If
 
                         Me.m_ChangeDetectionManager.RequestSynchronization(result.Identifier, action)
@@ -431,7 +431,7 @@ Namespace IP2
         ''' </summary>
         Private Function AskImportConfirmation(selection As List(Of ChangeDetectionResult)) As Boolean
             Dim importResults As New List(Of ChangeDetectionResult)(selection.Where(Function(r) r.Change.Actions.Contains(ChangeSynchronizationAction.Import)))
-            Dim readResults As New List(Of ChangeDetectionResult)(selection.Where(Function(r) r.Change.Actions.Contains(ChangeSynchronizationAction.ReadDevice)))
+            Dim readResults As New List(Of ChangeDetectionResult)(selection.Where(Function(r) r.Change.Actions.Contains(ChangeSynchronizationAction.Read)))
 
             Dim result As Boolean = False
 
@@ -578,7 +578,7 @@ Namespace IP2
                     End If
 
                     Dim lambdaRefreshFailure = Sub(t As ToolBase)
-                                                   DirectCast(t.SharedProps, ToolPropsBase).Caption = caption
+                                                   t.SharedProps.Caption = caption
                                                    t.SharedProps.Visible = (syncFailedCount <> 0)
                                                End Sub
 
@@ -955,7 +955,7 @@ Namespace IP2
                 Else
                     ' Only the change to Working updates the label, so it names the item currently
                     ' being processed.
-                    If e.NewValue = WorkItemState.Working Then
+                    If e.NewValue = WorkItemState.Executing Then
                         Me.UpdateProgressText(CType(e.WorkItem, IP2ChangeSynchronizationWorkItem))
                     End If
                 End If
@@ -996,7 +996,7 @@ Namespace IP2
         Private Sub UnregisterAllSynchronizationInfoEventHandlers()
             SyncLock Me.m_SynchronizationInfoWithEventHandlers
                 ' Iterates a copy because each call removes from the list being locked.
-                For Each info In Me.m_SynchronizationInfoWithEventHandlers.ToList
+                For Each info As ChangeSynchronizationInfo In Me.m_SynchronizationInfoWithEventHandlers.ToList
                     Me.UnregisterSynchonizationInfoEventHandlers(info)
                 Next
             End SyncLock
@@ -1180,7 +1180,7 @@ Namespace IP2
                             cancel)
 
                     Me.m_FormClosingWaitTask.ContinueWith(
-                        Sub(task As Task)
+                        Sub(task As System.Threading.Tasks.Task)
                             ' The result is stored before the task is cleared. That way the Close
                             ' issued by EndFormClosingAsyncWait takes ConfirmClosing's
                             ' completed-wait branch instead of prompting again. The continuation
@@ -1325,9 +1325,9 @@ Namespace IP2
 
         Private Sub UpdateProgressText(workItem As IP2ChangeSynchronizationWorkItem)
             Select Case workItem.Action
-                Case ChangeSynchronizationAction.WriteDevice
+                Case ChangeSynchronizationAction.Write
                     Me.SetProgressText(String.Format("Writing {0}", Me.m_ChangeDetectionManager.FormatIdentifier(workItem.Identifier)))
-                Case ChangeSynchronizationAction.ReadDevice
+                Case ChangeSynchronizationAction.Read
                     Me.SetProgressText(String.Format("Reading {0}", Me.m_ChangeDetectionManager.FormatIdentifier(workItem.Identifier)))
                 Case ChangeSynchronizationAction.Import
                     Me.SetProgressText(String.Format("Importing {0}", Me.m_ChangeDetectionManager.FormatIdentifier(workItem.Identifier)))

@@ -1086,7 +1086,7 @@ Namespace IP2
 
 #Region "Object in project verification"
 
-        Private Function IsObjectInProject(obj As IObjectImportInfo) As Boolean
+        Protected Function IsObjectInProject(obj As IObjectImportInfo) As Boolean
             Return ImportHandler.IsObjectInProject(obj)
         End Function
 
