@@ -133,16 +133,16 @@ Public Class BacnetIPPriorityArrayForm
   Private Function GetPropertyIdentifiersToRead() As List(Of PropertyIdentifier)
     Dim properties As New List(Of PropertyIdentifier)
     Select Case Resource.ObjectType
-      Case ObjectType.BacnetBinaryInputObjectType,
-           ObjectType.BacnetBinaryOutputObjectType,
-           ObjectType.BacnetBinaryValueObjectType
-        properties.AddRange({PropertyIdentifier.PropInactiveText, PropertyIdentifier.PropActiveText})
-      Case ObjectType.BacnetMultiStateInputObjectType,
-           ObjectType.BacnetMultiStateOutputObjectType,
-           ObjectType.BacnetMultiStateValueObjectType
-        properties.Add(PropertyIdentifier.PropStateText)
+      Case ObjectType.BinaryInput,
+           ObjectType.BinaryOutput,
+           ObjectType.BinaryValue
+        properties.AddRange({PropertyIdentifier.InactiveText, PropertyIdentifier.ActiveText})
+      Case ObjectType.MultiStateInput,
+           ObjectType.MultiStateOutput,
+           ObjectType.MultiStateValue
+        properties.Add(PropertyIdentifier.StateText)
     End Select
-    properties.AddRange({PropertyIdentifier.PropPresentValue, PropertyIdentifier.PropPriorityArray})
+    properties.AddRange({PropertyIdentifier.PresentValue, PropertyIdentifier.PriorityArray})
 
     Return properties
   End Function
@@ -158,15 +158,15 @@ Public Class BacnetIPPriorityArrayForm
       Dim prop As ObjectProperty
       prop = New GenericProperty(Of Single)(m_Component, GetDisplayName(value))
       Select Case Resource.ObjectType
-        Case ObjectType.BacnetBinaryInputObjectType,
-             ObjectType.BacnetBinaryOutputObjectType,
-             ObjectType.BacnetBinaryValueObjectType
+        Case ObjectType.BinaryInput,
+             ObjectType.BinaryOutput,
+             ObjectType.BinaryValue
           ' The lambda runs when the editor asks for members, so it uses the state texts in
           ' m_PropertyValuesFromDevice at that time.
           prop.AddAttribute(New CustomEnumProviderAttribute(Function() GetBinaryMembers()))
-        Case ObjectType.BacnetMultiStateInputObjectType,
-             ObjectType.BacnetMultiStateOutputObjectType,
-             ObjectType.BacnetMultiStateValueObjectType
+        Case ObjectType.MultiStateInput,
+             ObjectType.MultiStateOutput,
+             ObjectType.MultiStateValue
           prop.AddAttribute(New CustomEnumProviderAttribute(Function() GetMultiStateMembers()))
       End Select
       m_Component.AddProperty(prop)
@@ -174,9 +174,9 @@ Public Class BacnetIPPriorityArrayForm
 
     ' BACnet reserves priority 6 for minimum on/off time, and the present value is computed from
     ' the array, so neither is editable.
-    m_Component.Properties(GetDisplayName(CommandPriority.Priority6)) _
+    m_Component.Properties(GetDisplayName(CommandPriority.MinimumOnOff)) _
       .AddAttribute(New OperationalAttribute(False, PropertyOperationState.ReadOnly))
-    m_Component.Properties(GetDisplayName(CommandPriority.PresentValue)) _
+    m_Component.Properties(GetDisplayName(CommandPriority.Invalid)) _
       .AddAttribute(New OperationalAttribute(False, PropertyOperationState.ReadOnly))
 
   End Sub
@@ -229,7 +229,7 @@ Public Class BacnetIPPriorityArrayForm
   End Function
 
   Private Function GetDisplayName(value As CommandPriority) As String
-    If value = CommandPriority.PresentValue Then
+    If value = CommandPriority.Invalid Then
       Return "Present value"
     End If
     Dim fi = value.GetType().GetField(value.ToString())
@@ -249,7 +249,7 @@ Public Class BacnetIPPriorityArrayForm
       Exit Sub
     End If
     ' Only the present value and priority array are refreshed; state texts stay as read at load.
-    SetValuesToComponents(ReadValueFromNetwork({PropertyIdentifier.PropPresentValue, PropertyIdentifier.PropPriorityArray}.ToList))
+    SetValuesToComponents(ReadValueFromNetwork({PropertyIdentifier.PresentValue, PropertyIdentifier.PriorityArray}.ToList))
   End Sub
 
   Private Sub btnCancel_Click(sender As Object, e As EventArgs) Handles btnCancel.Click
@@ -263,7 +263,7 @@ Public Class BacnetIPPriorityArrayForm
     End If
     WriteValueToNetwork()
     ' Reading back after the write shows what the device actually holds at each priority.
-    SetValuesToComponents(ReadValueFromNetwork({PropertyIdentifier.PropPresentValue, PropertyIdentifier.PropPriorityArray}.ToList))
+    SetValuesToComponents(ReadValueFromNetwork({PropertyIdentifier.PresentValue, PropertyIdentifier.PriorityArray}.ToList))
   End Sub
 
   Private Sub btnOK_Click(sender As Object, e As EventArgs) Handles btnOK.Click
@@ -279,17 +279,17 @@ Public Class BacnetIPPriorityArrayForm
 
   Private Sub SetValuesToComponents(propertyValues As Dictionary(Of PropertyIdentifier, Object))
     ' A failed or offline read returns Nothing, and then the editors keep their current values.
-    If propertyValues Is Nothing OrElse Not propertyValues.ContainsKey(PropertyIdentifier.PropPriorityArray) Then
+    If propertyValues Is Nothing OrElse Not propertyValues.ContainsKey(PropertyIdentifier.PriorityArray) Then
       Exit Sub
     End If
 
-    Dim priorities As PriorityArray = DirectCast(propertyValues(PropertyIdentifier.PropPriorityArray), PriorityArray)
+    Dim priorities As PriorityArray = DirectCast(propertyValues(PropertyIdentifier.PriorityArray), PriorityArray)
 
     For Each value As CommandPriority In [Enum].GetValues(GetType(CommandPriority))
       Dim prop As ObjectProperty = Component.Properties(GetDisplayName(value))
       ' Members above zero are priority slots at index value - 1, so a member valued 8 reads
       ' Priorities(7); the zero member reads the present value instead.
-      Dim val As Object = If(value > 0, priorities.Priorities(value - 1).EffectiveValue, propertyValues(PropertyIdentifier.PropPresentValue))
+      Dim val As Object = If(value > 0, priorities.Priorities(value - 1).EffectiveValue, propertyValues(PropertyIdentifier.PresentValue))
       ' A missing or empty value becomes NaN, which matches the "Null" enum member built in
       ' GetPropertyEnumMembers.
       prop.FastSetValue(If(String.IsNullOrEmpty(val), Single.NaN, val))
@@ -304,7 +304,7 @@ Public Class BacnetIPPriorityArrayForm
       Dim prop As ObjectProperty = Component.Properties(GetDisplayName(priority))
       If prop.HasChanged Then
         ' Each changed slot is written as its own present-value write at that priority.
-        BacnetIPObjectPropertyHelper.WriteObjectProperty(Resource, PropertyIdentifier.PropPresentValue, BacnetObjectPropertyHelper.GetPresentValueToWrite(Resource.GetObjectIdentifier, prop.Value), priority, -1, -1)
+        BacnetIPObjectPropertyHelper.WriteObjectProperty(Resource, PropertyIdentifier.PresentValue, BacnetObjectPropertyHelper.GetPresentValueToWrite(Resource.GetObjectIdentifier, prop.Value), priority, -1, -1)
       End If
     Next
   End Sub
@@ -316,10 +316,10 @@ Public Class BacnetIPPriorityArrayForm
   Private Function GetBinaryStateTextList() As List(Of String)
     Dim stateList As New List(Of String)
     If m_PropertyValuesFromDevice IsNot Nothing AndAlso
-       m_PropertyValuesFromDevice.ContainsKey(PropertyIdentifier.PropInactiveText) AndAlso
-       m_PropertyValuesFromDevice.ContainsKey(PropertyIdentifier.PropActiveText) Then
-      stateList.AddRange({CStr(m_PropertyValuesFromDevice(PropertyIdentifier.PropInactiveText)),
-                         CStr(m_PropertyValuesFromDevice(PropertyIdentifier.PropActiveText))})
+       m_PropertyValuesFromDevice.ContainsKey(PropertyIdentifier.InactiveText) AndAlso
+       m_PropertyValuesFromDevice.ContainsKey(PropertyIdentifier.ActiveText) Then
+      stateList.AddRange({CStr(m_PropertyValuesFromDevice(PropertyIdentifier.InactiveText)),
+                         CStr(m_PropertyValuesFromDevice(PropertyIdentifier.ActiveText))})
     Else
       stateList.AddRange({"Inactive", "Active"})
     End If
@@ -329,9 +329,9 @@ Public Class BacnetIPPriorityArrayForm
   Private Function GetMultiStatesStateTextList() As List(Of String)
     Dim stateList As New List(Of String)()
     If m_PropertyValuesFromDevice IsNot Nothing AndAlso
-       m_PropertyValuesFromDevice.ContainsKey(PropertyIdentifier.PropStateText) Then
+       m_PropertyValuesFromDevice.ContainsKey(PropertyIdentifier.StateText) Then
       ' If no state text was read, the list is empty and only "Null" is offered.
-      stateList.AddRange(CType(m_PropertyValuesFromDevice(PropertyIdentifier.PropStateText), IEnumerable(Of String)))
+      stateList.AddRange(CType(m_PropertyValuesFromDevice(PropertyIdentifier.StateText), IEnumerable(Of String)))
     End If
     Return stateList
   End Function
