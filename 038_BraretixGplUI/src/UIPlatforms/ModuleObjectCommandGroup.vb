@@ -25,5 +25,6 @@ Public Enum ModuleObjectCommandGroup
     LightOutput = 10
     LightAndSunblindInput = 11
     Wireless = 12
+    DiagnosticModule = 13
 End Enum
 End Namespace
