@@ -32,7 +32,8 @@ Public Enum ResourceMode
     Runtime                         = 2 ^ 26
     SupportTool                     = 2 ^ 27
     Template                        = 2 ^ 28
-    V0V2                            = 2 ^ 29
+    ' The IP2 binding manager creates its V0V2 resource inactive: the mode allows it.
+    V0V2                            = 2 ^ 29 Or InactiveAllowed
 
     ''' <summary>
     ''' The resources of the type may be given new numbers. No file settles the value: it takes
