@@ -303,6 +303,18 @@ Namespace Xml
 			Return node.InnerText
 		End Function
 
+		''' <summary>
+		''' The path of elements from the document down to a node, e.g. /DeviceMappings/DeviceMapping, for messages.
+		''' </summary>
+		Public Shared Function GetNodeAbsolutePath(ByVal node As XmlNode) As String
+			Dim path As String = String.Empty
+			While node IsNot Nothing AndAlso node.NodeType = XmlNodeType.Element
+				path = "/" & node.Name & path
+				node = node.ParentNode
+			End While
+			Return path
+		End Function
+
 #End Region
 
     ''' <summary>

@@ -32,6 +32,10 @@ Namespace Shapes.Blocks
             [IP] = 345
             [Miscellaneous] = 346
             [Device] = 347
+            ''' <summary> Categories of the nLight plug-in's blocks (values chosen: no file settles them). </summary>
+            [Gateway] = 348
+            [IPSecondary] = 349
+            [FieldInterface] = 350
             [NotDefined] = 255
             [User] = 1000
         End Enum

@@ -28,7 +28,7 @@ Namespace Model.Configuration.IP.NLight
 
 		Protected Overrides Sub InternalReadFromXmlNode(ByVal node As Xml.XmlNode, ByVal inContainerNode As Boolean)
 			Try
-				Me.ObjectToRead.NotifyBeginRead(Me)
+				DirectCast(ObjectToRead, Braretix.Shared.ObjectRead.IReadableAware).NotifyBeginRead(Me)
 
 				Me.ReadResourceNumberFromXmlNode(node)
 
@@ -95,7 +95,7 @@ Namespace Model.Configuration.IP.NLight
 
 			Finally
 				' This always pairs with NotifyBeginRead, even when a node throws.
-				Me.ObjectToRead.NotifyEndRead(Me)
+				DirectCast(ObjectToRead, Braretix.Shared.ObjectRead.IReadableAware).NotifyEndRead(Me)
 			End Try
 		End Sub
 

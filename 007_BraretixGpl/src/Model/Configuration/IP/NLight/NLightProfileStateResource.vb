@@ -33,7 +33,7 @@ Namespace Model.Configuration.IP.NLight
 		''' </summary>
 		Public Overrides ReadOnly Property ObjectType As ObjectType
 			Get
-				Return Braretix.Network.Data.Bacnet.ObjectType.BacnetBinaryValue
+				Return Braretix.Network.Data.Bacnet.ObjectType.BinaryValue
 			End Get
 		End Property
 

@@ -26,6 +26,17 @@ Namespace Model.Platforms.IP.NLight
             Next
         End Sub
 
+        ''' <summary>
+        ''' The device templates nLight adds, embedded as Braretix.Gpl.NLightDeviceTemplate.xml.
+        ''' </summary>
+        Public Overrides Function GetDeviceTemplateExtension() As String
+            Using templateStream As IO.Stream = System.Reflection.Assembly.GetExecutingAssembly().GetManifestResourceStream("Braretix.Gpl.NLightDeviceTemplate.xml")
+                Dim res() As Byte = New Byte(CInt(templateStream.Length) - 1) {}
+                templateStream.Read(res, 0, res.Length)
+                Return System.Text.Encoding.ASCII.GetString(res)
+            End Using
+        End Function
+
     End Class
 
 End Namespace

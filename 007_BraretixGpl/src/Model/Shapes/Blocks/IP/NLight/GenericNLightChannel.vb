@@ -55,8 +55,8 @@ Namespace Model.Shapes.Blocks.IP.NLight
     End Sub
 
     Private Sub CreatePorts()
-      InputPorts.Add(New InputPort(Me, "Number", PortType.Signal1Bit, True, 1))
-      NumberInput.Configuration.DependencyOnly = True
+      InputPorts.Add(New InputPort(Me, "Number", PortType.Digital, True, 1))
+      CType(NumberInput.Configuration, InputPortConfiguration).DependencyOnly = True
 
       ' Create "feature" ports
       CreateFeaturePorts()
@@ -82,25 +82,25 @@ Namespace Model.Shapes.Blocks.IP.NLight
     End Sub
 
     Private Sub GatherFeaturePorts(featureInputPorts As List(Of InputPort), featureOutputPorts As List(Of OutputPort))
-      For Each info In GetFeaturePortInfos()
+      For Each info As FeaturePortInfo In GetFeaturePortInfos()
         Dim featureName = NLightFeatureHelper.ShortFormatFeature(info.Feature)
 
         ' Only value objects (analog or binary value) are writable, so only they get an input
         ' port. Input objects are read-only and get outputs alone.
-        If info.ObjectType = ObjectType.AnalogValue OrElse info.ObjectType = ObjectType.BinaryValue Then featureInputPorts.Add(New InputPort(Me, featureName, PortType.Signal1Bit))
-        featureOutputPorts.Add(New OutputPort(Me, featureName, PortType.Signal1Bit))
+        If info.ObjectType = ObjectType.AnalogValue OrElse info.ObjectType = ObjectType.BinaryValue Then featureInputPorts.Add(New InputPort(Me, featureName, PortType.Digital))
+        featureOutputPorts.Add(New OutputPort(Me, featureName, PortType.Digital))
         ' Last is the value port added just above, so this must run before any status port is
         ' appended.
         If info.ObjectType = ObjectType.BinaryInput OrElse info.ObjectType = ObjectType.BinaryValue Then featureOutputPorts.Last.Format = New BooleanFormat
         ' Every feature gets a hidden OutOfService output. For example, dim level gives one input
         ' and three outputs, relay state the same, and occupied no input and four outputs.
-        featureOutputPorts.Add(New OutputPort(Me, featureName & "." & NameOf(OutputState.CurrentData.OutOfService), PortType.Signal1Bit) With {.Visible = False})
-        If info.ObjectType = ObjectType.AnalogValue OrElse info.ObjectType = ObjectType.BinaryValue Then featureOutputPorts.Add(New OutputPort(Me, featureName & "." & NameOf(OutputState.CurrentData.Update), PortType.Signal1Bit) With {.Visible = False})
+        featureOutputPorts.Add(New OutputPort(Me, featureName & "." & NameOf(OutputState.CurrentData.OutOfService), PortType.Digital) With {.Visible = False})
+        If info.ObjectType = ObjectType.AnalogValue OrElse info.ObjectType = ObjectType.BinaryValue Then featureOutputPorts.Add(New OutputPort(Me, featureName & "." & NameOf(OutputState.CurrentData.Update), PortType.Digital) With {.Visible = False})
         ' Fault and Reliability only exist on input objects, while Update only exists on value
         ' objects.
         If info.ObjectType = ObjectType.AnalogInput OrElse info.ObjectType = ObjectType.BinaryInput Then
-          featureOutputPorts.Add(New OutputPort(Me, featureName & "." & NameOf(OutputState.CurrentData.Fault), PortType.Signal1Bit) With {.Visible = False})
-          featureOutputPorts.Add(New OutputPort(Me, featureName & "." & NameOf(OutputState.CurrentData.Reliability), PortType.Signal1Bit) With {.Visible = False, .Format = GeneralEnumerationManager.Instance.GetEnumerationFormat("Bacnet.Standard.Reliability")})
+          featureOutputPorts.Add(New OutputPort(Me, featureName & "." & NameOf(OutputState.CurrentData.Fault), PortType.Digital) With {.Visible = False})
+          featureOutputPorts.Add(New OutputPort(Me, featureName & "." & NameOf(OutputState.CurrentData.Reliability), PortType.Digital) With {.Visible = False, .Format = GeneralEnumerationManager.Instance.GetEnumerationFormat("Bacnet.Standard.Reliability")})
         End If
       Next
     End Sub

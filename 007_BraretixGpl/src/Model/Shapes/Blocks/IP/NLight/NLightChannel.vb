@@ -130,7 +130,7 @@ Namespace Model.Shapes.Blocks.IP.NLight
     End Sub
 
     Private Sub CreatePorts()
-      OutputPorts.Add(New OutputPort(Me, "Number", PortType.Signal1Bit))
+      OutputPorts.Add(New OutputPort(Me, "Number", PortType.Digital))
       NumberOutput.Visible = False
 
       ' These counts mark where the fixed ports end, and RemoveDynamicPorts trims back to them.
@@ -158,7 +158,7 @@ Namespace Model.Shapes.Blocks.IP.NLight
     Public Sub UpdateContent(resource As Configuration.ConfigurableResource) Implements IResourceDrivenContent.UpdateContent
       ' The block state, minus connections, is captured before the ports are torn down and
       ' rebuilt, then restored once the new ports exist.
-      Dim blockState = New BlockState(Me, BlockStateOptions.All And Not BlockStateOptions.Connections)
+      Dim blockState = New BlockState(Me, BlockStateOptions.All And Not BlockStateOptions.Links)
       ' An index of -1 is left as it is. An index that is already set follows the resource's
       ' index.
       If Not Index = -1 AndAlso Not Index = resource.Index Then
@@ -194,20 +194,20 @@ Namespace Model.Shapes.Blocks.IP.NLight
         ' A NLightChannelOccupiedResource is handled as a BACnet binary input
         If TypeOf bacnetObject Is NLightChannelOccupiedResource Then portObjectType = ObjectType.BinaryInput
 
-        If portObjectType = ObjectType.AnalogValue OrElse portObjectType = ObjectType.BinaryValue Then InputPorts.Add(New InputPort(Me, bacnetObject.ShortObjectName.Value, PortType.Signal1Bit)) ' If RW, add InputPort
-        OutputPorts.Add(New OutputPort(Me, bacnetObject.ShortObjectName.Value, PortType.Signal1Bit))
+        If portObjectType = ObjectType.AnalogValue OrElse portObjectType = ObjectType.BinaryValue Then InputPorts.Add(New InputPort(Me, bacnetObject.ShortObjectName.Value, PortType.Digital)) ' If RW, add InputPort
+        OutputPorts.Add(New OutputPort(Me, bacnetObject.ShortObjectName.Value, PortType.Digital))
         ' The value port is found by its short name. Binary input and binary value ports show as
         ' Boolean.
         If portObjectType = ObjectType.BinaryInput OrElse portObjectType = ObjectType.BinaryValue Then OutputPorts(bacnetObject.ShortObjectName.Value).Format = New BooleanFormat
-        OutputPorts.Add(New OutputPort(Me, bacnetObject.ShortObjectName.Value & "." & NameOf(OutputState.CurrentData.OutOfService), PortType.Signal1Bit) With {.Visible = False})
+        OutputPorts.Add(New OutputPort(Me, bacnetObject.ShortObjectName.Value & "." & NameOf(OutputState.CurrentData.OutOfService), PortType.Digital) With {.Visible = False})
         ' Update flag, available only on input-enabled object (they behave like ReadWriteObjectResource)
-        If portObjectType = ObjectType.AnalogValue OrElse portObjectType = ObjectType.BinaryValue Then OutputPorts.Add(New OutputPort(Me, bacnetObject.ShortObjectName.Value & "." & NameOf(OutputState.CurrentData.Update), PortType.Signal1Bit) With {.Visible = False})
+        If portObjectType = ObjectType.AnalogValue OrElse portObjectType = ObjectType.BinaryValue Then OutputPorts.Add(New OutputPort(Me, bacnetObject.ShortObjectName.Value & "." & NameOf(OutputState.CurrentData.Update), PortType.Digital) With {.Visible = False})
         ' Available only on input-only objects
         If portObjectType = ObjectType.AnalogInput OrElse portObjectType = ObjectType.BinaryInput Then
           ' This mirrors GatherFeaturePorts in the generic block, so ports get the same names and
           ' visibility once a channel is assigned.
-          OutputPorts.Add(New OutputPort(Me, bacnetObject.ShortObjectName.Value & "." & NameOf(OutputState.CurrentData.Fault), PortType.Signal1Bit) With {.Visible = False})
-          OutputPorts.Add(New OutputPort(Me, bacnetObject.ShortObjectName.Value & "." & NameOf(OutputState.CurrentData.Reliability), PortType.Signal1Bit) With {.Visible = False, .Format = GeneralEnumerationManager.Instance.GetEnumerationFormat("Bacnet.Standard.Reliability")})
+          OutputPorts.Add(New OutputPort(Me, bacnetObject.ShortObjectName.Value & "." & NameOf(OutputState.CurrentData.Fault), PortType.Digital) With {.Visible = False})
+          OutputPorts.Add(New OutputPort(Me, bacnetObject.ShortObjectName.Value & "." & NameOf(OutputState.CurrentData.Reliability), PortType.Digital) With {.Visible = False, .Format = GeneralEnumerationManager.Instance.GetEnumerationFormat("Bacnet.Standard.Reliability")})
         End If
       Next
     End Sub

@@ -141,7 +141,7 @@ Namespace Model.Shapes.Blocks.IP.NLight
 
         Public Sub UpdateContent(resource As ConfigurableResource) Implements IResourceDrivenContent.UpdateContent
             ' Backup state only once, otherwise content resize will fail
-            Dim backupState = New BlockState(Me, BlockStateOptions.AllPorts Or BlockStateOptions.PortConnections Or BlockStateOptions.PortVisibility)
+            Dim backupState = New BlockState(Me, BlockStateOptions.InputsOutputs Or BlockStateOptions.Links Or BlockStateOptions.PortVisibility)
 
             ' An index of -1 is left unchanged here, and the port rebuild below still runs.
             If Me.Index <> -1 AndAlso Me.Index <> resource.Index Then
@@ -363,7 +363,7 @@ Namespace Model.Shapes.Blocks.IP.NLight
         ''' </summary>
         Private Sub DeattachFromResource(resource As ConfigurableResource) Implements IResourceDrivenContent.DeattachFromResource
             ' Keeps the block state so that the next update can restore the ports and connections.
-            m_BackupState = New BlockState(Me, BlockStateOptions.AllPorts Or BlockStateOptions.PortConnections Or BlockStateOptions.PortVisibility)
+            m_BackupState = New BlockState(Me, BlockStateOptions.InputsOutputs Or BlockStateOptions.Links Or BlockStateOptions.PortVisibility)
 
             IndexProperty.ReleaseResource()
 
@@ -380,7 +380,7 @@ Namespace Model.Shapes.Blocks.IP.NLight
                 'Restoring will rebuild the connections kept by the backup.
                 backupState = m_BackupState
             Else
-                backupState = New BlockState(Me, BlockStateOptions.AllPorts Or BlockStateOptions.PortConnections Or BlockStateOptions.PortVisibility)
+                backupState = New BlockState(Me, BlockStateOptions.InputsOutputs Or BlockStateOptions.Links Or BlockStateOptions.PortVisibility)
             End If
             ' Cleared on every update, so a detach snapshot is reused at most once.
             m_BackupState = Nothing

@@ -1,0 +1,47 @@
+Imports System.ComponentModel
+Imports System.Threading
+Imports System.Xml
+Imports Braretix.Gpl.Network.Data.NLight
+
+Namespace Model.Configuration.IP.NLight.Import
+
+    ''' <summary>
+    ''' Imports nLight channels from the device: each one's configuration is read from the device's
+    ''' REST service into the project's channel resource of the same identifier, created when the
+    ''' project has none.
+    ''' </summary>
+    Public Class NLightChannelImportRequest
+        Inherits NLightImportRequest(Of NLightChannelInfo)
+
+        Public Sub New(project As Project, objectsToImport As IEnumerable(Of NLightChannelInfo), synchronizationObject As ISynchronizeInvoke)
+            MyBase.New(project, objectsToImport, synchronizationObject)
+        End Sub
+
+        Protected Overrides Sub ImportObjects(objectsToImport As List(Of NLightChannelInfo), cancellationToken As CancellationToken)
+            For Each info As NLightChannelInfo In objectsToImport
+                cancellationToken.ThrowIfCancellationRequested()
+                Result.RemainingObjectsToImport.Remove(info)
+
+                Dim doc As New XmlDocument()
+                doc.LoadXml(RequestConfigurationXml(String.Format("protocols/nlight/channels/{0}?&encode=xml&$expand=*($levels=1)", info.UniqueId)))
+                Dim node As XmlNode = doc.SelectSingleNode("//NLightChannel")
+                If node Is Nothing Then
+                    ' The device does not know this channel.
+                    Result.NotImportedObjects.Add(info)
+                    Continue For
+                End If
+
+                Dim resource = Project.ResourceManager.GetResources(Of NLightChannelResource)(True).FirstOrDefault(Function(r) String.Equals(r.UniqueId.Value, info.UniqueId, StringComparison.OrdinalIgnoreCase))
+                Dim created As Boolean = resource Is Nothing
+                If created Then
+                    resource = DirectCast(Project.ResourceManager.CreateNextResource(GetType(NLightChannelResource)), NLightChannelResource)
+                End If
+                Dim reader As New NLightChannelResourceXmlReader() With {.ObjectToRead = resource}
+                reader.ReadFromXmlNode(node, New NLightChannelXmlReadOptions() With {.AllowTypeChanges = created, .AllowGatewayTypeChanges = created})
+                Result.ImportedObjects.Add(info)
+            Next
+        End Sub
+
+    End Class
+
+End Namespace

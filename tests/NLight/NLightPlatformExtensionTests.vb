@@ -1,0 +1,40 @@
+Imports Braretix.Gpl.Model.Configuration.IP.NLight
+Imports Braretix.Gpl.Model.Platforms.IP.NLight
+Imports Braretix.Gpl.Network.Data.NLight
+
+''' <summary>The nLight plug-in's model side as the IP platform takes it in (007).</summary>
+Public Class NLightPlatformExtensionTests
+
+    <Fact>
+    Public Sub RegistrationPutsItsResourcesBlocksAndDeviceTemplateOnThePlatform()
+        Dim extension As New NLightPlatformExtension(Nothing)
+
+        Assert.Contains(GetType(NLightDeviceResource), extension.SupportedResourceTypes)
+        Assert.Contains(GetType(NLightProfileResource), extension.SupportedResourceTypes)
+        Assert.Contains(GetType(NLightChannelResource), extension.SupportedResourceTypes)
+        Assert.Contains(GetType(NLightRelayStateResource), extension.SupportedResourceTypes)
+        Assert.True(extension.CompilationMethods.ContainsKey(GetType(Braretix.Gpl.Model.Shapes.Blocks.IP.NLight.NLightDevice)))
+        Dim template As New Xml.XmlDocument()
+        template.LoadXml(extension.GetDeviceTemplateExtension())
+        Assert.NotNull(template.SelectSingleNode("/DeviceTemplates/DeviceTemplate"))
+    End Sub
+
+    <Fact>
+    Public Sub ChannelsReadFromTheDeviceTellModeTypeAndGatewayFromTheirValues()
+        Dim doc As New Xml.XmlDocument()
+        doc.LoadXml("<Channels><NLightChannel><ChannelType>18</ChannelType><Label>Hall</Label></NLightChannel>" &
+                    "<NLightChannel><ChannelType>3</ChannelType><DeviceType>FIRST</DeviceType><ZoneID>2</ZoneID><ChannelNumber>5</ChannelNumber></NLightChannel>" &
+                    "<NLightChannel><ChannelType>1</ChannelType><DeviceType>BRIDGE</DeviceType></NLightChannel></Channels>")
+        Dim channels As New NLightChannelInfoCollection()
+        channels.ReadFromXmlDocument(doc)
+
+        Assert.Equal(NLightChannelMode.Global, channels(0).GetChannelMode())
+        Assert.Equal(NLightChannelType.Switch, channels(0).GetChannelType())
+        Assert.Equal(NLightChannelMode.Local, channels(1).GetChannelMode())
+        Assert.Equal(NLightChannelType.Photocell, channels(1).GetChannelType())
+        Assert.Equal(NLightChannelGatewayType.First, channels(1).GetGatewayType())
+        Assert.Equal(NLightChannelGatewayType.SpecificBridge, channels(2).GetGatewayType())
+        Assert.True(channels.ContainsFirstBridgeAmbiguity())
+    End Sub
+
+End Class
