@@ -97,6 +97,121 @@ Namespace Model.Configuration.IP.NLight
             Return resource.GetObjects().ToList()
         End Function
 
+        Public Shared Sub DeleteNLightChannelResources(project As Project)
+            For Each resource In project.ResourceManager.GetResources(Of NLightChannelResource)(True)
+                resource.Delete()
+            Next
+        End Sub
+
+#End Region
+
+#Region "Devices"
+
+        ''' <summary>
+        ''' Adds to the device the BACnet object of a feature, on the given pole for a pole feature,
+        ''' unless the device has it already.
+        ''' </summary>
+        Public Shared Function AddFeatureToDeviceResource(resource As NLightDeviceResource, feature As NLightFeature, poleNumber As Integer?) As NLightBacnetObjectResource
+            Dim existing = resource.GetObjects().FirstOrDefault(Function(o) o.Feature = feature AndAlso
+                (Not poleNumber.HasValue OrElse (TypeOf o Is INLightPoleFeatureResource AndAlso DirectCast(o, INLightPoleFeatureResource).PoleNumberProperty.Value = poleNumber.Value)))
+            If existing IsNot Nothing Then Return existing
+
+            Return AddObjectResource(resource, feature, poleNumber)
+        End Function
+
+        ''' <summary>
+        ''' The device's model and its features (per pole for the pole features) as a template.
+        ''' </summary>
+        Public Shared Function GetTemplateInfoFromResource(resource As NLightDeviceResource) As NLightDeviceTemplateInfo
+            Dim templateInfo As New NLightDeviceTemplateInfo(resource.Model.Value)
+
+            For Each objectResource In resource.GetObjects()
+                Dim featureInfo As New NLightFeatureInfo(objectResource.Feature)
+                If TypeOf objectResource Is INLightPoleFeatureResource Then
+                    Dim poleNumber = DirectCast(objectResource, INLightPoleFeatureResource).PoleNumberProperty.Value
+                    Dim pole = templateInfo.Poles.Find(Function(p) p.Number = poleNumber)
+                    If pole Is Nothing Then
+                        pole = New NLightDevicePoleInfo(poleNumber)
+                        templateInfo.Poles.Add(pole)
+                    End If
+                    featureInfo.SetOwner(pole)
+                    pole.Features.Add(featureInfo)
+                Else
+                    featureInfo.SetOwner(templateInfo)
+                    templateInfo.Features.Add(featureInfo)
+                End If
+            Next
+
+            Return templateInfo
+        End Function
+
+        Public Shared Sub SaveResourceAsTemplate(resource As NLightDeviceResource, templateFile As NLightDeviceTemplateFile)
+            templateFile.Save(GetTemplateInfoFromResource(resource))
+        End Sub
+
+        ''' <summary>
+        ''' Gives the device the template's model and exactly the template's features.
+        ''' </summary>
+        Public Shared Sub UpdateNLightDeviceResourceFromTemplate(resource As NLightDeviceResource, templateInfo As NLightDeviceTemplateInfo)
+            For Each objectResource In resource.GetObjects().ToList()
+                objectResource.Delete()
+            Next
+
+            resource.Model.Value = templateInfo.ModelName
+            For Each featureInfo In templateInfo.Features
+                AddFeatureToDeviceResource(resource, featureInfo.Id, Nothing)
+            Next
+            For Each pole In templateInfo.Poles
+                For Each featureInfo In pole.Features
+                    AddFeatureToDeviceResource(resource, featureInfo.Id, pole.Number)
+                Next
+            Next
+            resource.Save()
+        End Sub
+
+        ''' <summary>
+        ''' Reads the configuration of the chosen nLight device into the resource.
+        ''' </summary>
+        Public Shared Sub UpdateNLightDeviceResourceFromDeviceInfo(resource As NLightDeviceResource, deviceInfo As NLightDeviceInfo, options As NLightDeviceXmlReadOptions)
+            resource.UniqueIdentifier.FastSetValue(deviceInfo.Identifier)
+            resource.Label.Value = deviceInfo.Label
+            If options.AllowModelChanges Then
+                resource.Model.Value = deviceInfo.Model
+            End If
+            resource.Save()
+            resource.SetInSyncStatus(NLightConfigurationInSyncStatus.Unconfirmed)
+        End Sub
+
+        Public Shared Sub DeleteNLightDeviceResources(project As Project)
+            For Each resource In project.ResourceManager.GetResources(Of NLightDeviceResource)(True)
+                resource.Delete()
+            Next
+        End Sub
+
+#End Region
+
+#Region "Profiles"
+
+        Public Shared Function CreateNLightProfileResource(resourceManager As ResourceManager) As NLightProfileResource
+            Return DirectCast(resourceManager.CreateNextResource(GetType(NLightProfileResource)), NLightProfileResource)
+        End Function
+
+        ''' <summary>
+        ''' Gives the resource the chosen profile of the device.
+        ''' </summary>
+        Public Shared Sub UpdateNLightProfileResourceFromProfileInfo(resource As NLightProfileResource, profileInfo As NLightProfileInfo)
+            resource.ProfileName.Value = profileInfo.Name
+            resource.UniqueIdentifier.FastSetValue(profileInfo.Identifier)
+            resource.Save()
+            resource.SetInSyncStatus(NLightConfigurationInSyncStatus.Unconfirmed)
+        End Sub
+
+        Public Shared Sub DeleteNLightProfileResources(project As Project)
+            For Each resource In project.ResourceManager.GetResources(Of NLightProfileResource)(True)
+                resource.Delete()
+            Next
+        End Sub
+
 #End Region
 
 #Region "Objects"

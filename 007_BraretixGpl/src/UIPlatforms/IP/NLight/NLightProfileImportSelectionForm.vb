@@ -1,0 +1,45 @@
+Imports Braretix.Gpl.Model.Configuration.IP.NLight.Import
+Imports Braretix.Gpl.Network.Data.NLight
+Imports Braretix.Network.Win
+
+Namespace UIPlatforms.IP.NLight
+
+    ''' <summary>
+    ''' Lists the nLight profiles read from the device for the user to pick the ones to import.
+    ''' </summary>
+    Public Class NLightProfileImportSelectionForm
+        Inherits ObjectSelectionForm
+
+        Private m_ImportWorker As NLightImportWorker
+
+        ''' <summary>
+        ''' The worker the chosen profiles are imported through.
+        ''' </summary>
+        Public Property ImportWorker As NLightImportWorker
+            Get
+                Return m_ImportWorker
+            End Get
+            Set(value As NLightImportWorker)
+                m_ImportWorker = value
+            End Set
+        End Property
+
+        Public Sub New()
+            MyBase.New()
+            Text = "Select nLight Profiles"
+            AddColumn("name", "Name", NameOf(NLightProfileInfo.Name))
+            AddColumn("identifier", "Identifier", NameOf(NLightProfileInfo.Identifier))
+        End Sub
+
+        Private Sub AddColumn(key As String, text As String, memberName As String)
+            Dim column As New ObjectSelectionColumnDefinition(key) With {
+                .Text = text,
+                .PreferedWidth = 100
+            }
+            column.BindingInfos.Add(New ObjectSelectionColumnMemberBindingInfo(GetType(NLightProfileInfo), memberName))
+            ColumnDefinitions.Add(column)
+        End Sub
+
+    End Class
+
+End Namespace
