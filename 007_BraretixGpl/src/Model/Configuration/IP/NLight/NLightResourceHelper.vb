@@ -1,5 +1,6 @@
 Imports System.Xml
 Imports Braretix.Gpl.Network.Data.NLight
+Imports Braretix.Network.Data.Rest.Services
 
 Namespace Model.Configuration.IP.NLight
 
@@ -170,17 +171,27 @@ Namespace Model.Configuration.IP.NLight
         End Sub
 
         ''' <summary>
-        ''' Reads the configuration of the chosen nLight device into the resource.
+        ''' Reads the configuration of the chosen nLight device from the device into the resource.
         ''' </summary>
         Public Shared Sub UpdateNLightDeviceResourceFromDeviceInfo(resource As NLightDeviceResource, deviceInfo As NLightDeviceInfo, options As NLightDeviceXmlReadOptions)
-            resource.UniqueIdentifier.FastSetValue(deviceInfo.Identifier)
-            resource.Label.Value = deviceInfo.Label
-            If options.AllowModelChanges Then
-                resource.Model.Value = deviceInfo.Model
+            Dim xml = RequestConfigurationXml(resource, String.Format(DeviceConfigurationUri, deviceInfo.Identifier))
+            If Not ReadNLightDeviceResourceFromXml(resource, xml, options) Then
+                Throw New InvalidConfigurationException($"The device holds no nLight device '{deviceInfo.Identifier}'")
             End If
-            resource.Save()
-            resource.SetInSyncStatus(NLightConfigurationInSyncStatus.Unconfirmed)
         End Sub
+
+        ''' <summary>
+        ''' Reads the nLight device the device's configuration XML holds into the resource; False
+        ''' when it holds none.
+        ''' </summary>
+        Public Shared Function ReadNLightDeviceResourceFromXml(resource As NLightDeviceResource, xml As String, options As NLightDeviceXmlReadOptions) As Boolean
+            Dim node = GetConfigurationNode(xml, "NLightDevice")
+            If node Is Nothing Then Return False
+
+            Dim reader As New NLightDeviceResourceXmlReader() With {.ObjectToRead = resource}
+            reader.ReadFromXmlNode(node, options)
+            Return True
+        End Function
 
         Public Shared Sub DeleteNLightDeviceResources(project As Project)
             For Each resource In project.ResourceManager.GetResources(Of NLightDeviceResource)(True)
@@ -197,14 +208,23 @@ Namespace Model.Configuration.IP.NLight
         End Function
 
         ''' <summary>
-        ''' Gives the resource the chosen profile of the device.
+        ''' Reads the configuration of the chosen profile from the device into the resource.
         ''' </summary>
         Public Shared Sub UpdateNLightProfileResourceFromProfileInfo(resource As NLightProfileResource, profileInfo As NLightProfileInfo)
-            resource.ProfileName.Value = profileInfo.Name
-            resource.UniqueIdentifier.FastSetValue(profileInfo.Identifier)
-            resource.Save()
-            resource.SetInSyncStatus(NLightConfigurationInSyncStatus.Unconfirmed)
+            Dim xml = RequestConfigurationXml(resource, String.Format(ProfileConfigurationUri, profileInfo.Identifier))
+            If Not ReadNLightProfileResourceFromXml(resource, xml) Then
+                Throw New InvalidConfigurationException($"The device holds no nLight profile '{profileInfo.Name}'")
+            End If
         End Sub
+
+        Public Shared Function ReadNLightProfileResourceFromXml(resource As NLightProfileResource, xml As String) As Boolean
+            Dim node = GetConfigurationNode(xml, "NLightProfile")
+            If node Is Nothing Then Return False
+
+            Dim reader As New NLightProfileResourceXmlReader() With {.ObjectToRead = resource}
+            reader.ReadFromXmlNode(node)
+            Return True
+        End Function
 
         Public Shared Sub DeleteNLightProfileResources(project As Project)
             For Each resource In project.ResourceManager.GetResources(Of NLightProfileResource)(True)
@@ -319,6 +339,33 @@ Namespace Model.Configuration.IP.NLight
 #End Region
 
 #Region "Xml"
+
+        ''' <summary>
+        ''' The device's REST requests for the configuration of one nLight device, profile or
+        ''' channel (by its identifier).
+        ''' </summary>
+        Public Const DeviceConfigurationUri As String = "protocols/nlight/devices/{0}?&encode=xml&$expand=*($levels=1)"
+        Public Const ProfileConfigurationUri As String = "protocols/nlight/profiles/{0}?&encode=xml&$expand=*($levels=1)"
+        Public Const ChannelConfigurationUri As String = "protocols/nlight/channels/{0}?&encode=xml&$expand=*($levels=1)"
+
+        Private Shared Function RequestConfigurationXml(resource As ConfigurableResource, uri As String) As String
+            Return GetDevice(resource).GetService(Of IRestCommunicationService)().SendGetRequest(Of List(Of String))(uri, 1UI).Content
+        End Function
+
+        Private Shared Function GetConfigurationNode(xml As String, elementName As String) As XmlNode
+            Dim doc As New XmlDocument()
+            doc.LoadXml(xml)
+            Return doc.SelectSingleNode("//" & elementName)
+        End Function
+
+        Public Shared Function ReadNLightChannelResourceFromXml(resource As NLightChannelResource, xml As String, options As NLightChannelXmlReadOptions) As Boolean
+            Dim node = GetConfigurationNode(xml, "NLightChannel")
+            If node Is Nothing Then Return False
+
+            Dim reader As New NLightChannelResourceXmlReader() With {.ObjectToRead = resource}
+            reader.ReadFromXmlNode(node, options)
+            Return True
+        End Function
 
         ''' <summary>
         ''' The device gives an object's definition as the direct children of its node, where the

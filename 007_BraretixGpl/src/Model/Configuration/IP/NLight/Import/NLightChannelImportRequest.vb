@@ -1,6 +1,5 @@
 Imports System.ComponentModel
 Imports System.Threading
-Imports System.Xml
 Imports Braretix.Gpl.Network.Data.NLight
 
 Namespace Model.Configuration.IP.NLight.Import
@@ -22,23 +21,20 @@ Namespace Model.Configuration.IP.NLight.Import
                 cancellationToken.ThrowIfCancellationRequested()
                 Result.RemainingObjectsToImport.Remove(info)
 
-                Dim doc As New XmlDocument()
-                doc.LoadXml(RequestConfigurationXml(String.Format("protocols/nlight/channels/{0}?&encode=xml&$expand=*($levels=1)", info.UniqueId)))
-                Dim node As XmlNode = doc.SelectSingleNode("//NLightChannel")
-                If node Is Nothing Then
-                    ' The device does not know this channel.
-                    Result.NotImportedObjects.Add(info)
-                    Continue For
-                End If
-
+                Dim xml = RequestConfigurationXml(String.Format(NLightResourceHelper.ChannelConfigurationUri, info.UniqueId))
                 Dim resource = Project.ResourceManager.GetResources(Of NLightChannelResource)(True).FirstOrDefault(Function(r) String.Equals(r.UniqueId.Value, info.UniqueId, StringComparison.OrdinalIgnoreCase))
                 Dim created As Boolean = resource Is Nothing
                 If created Then
                     resource = DirectCast(Project.ResourceManager.CreateNextResource(GetType(NLightChannelResource)), NLightChannelResource)
                 End If
-                Dim reader As New NLightChannelResourceXmlReader() With {.ObjectToRead = resource}
-                reader.ReadFromXmlNode(node, New NLightChannelXmlReadOptions() With {.AllowTypeChanges = created, .AllowGatewayTypeChanges = created})
-                Result.ImportedObjects.Add(info)
+
+                If NLightResourceHelper.ReadNLightChannelResourceFromXml(resource, xml, New NLightChannelXmlReadOptions() With {.AllowTypeChanges = created, .AllowGatewayTypeChanges = created}) Then
+                    Result.ImportedObjects.Add(info)
+                Else
+                    ' The device does not know this channel.
+                    If created Then resource.Delete()
+                    Result.NotImportedObjects.Add(info)
+                End If
             Next
         End Sub
 

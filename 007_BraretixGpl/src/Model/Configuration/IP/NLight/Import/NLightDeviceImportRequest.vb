@@ -1,6 +1,5 @@
 Imports System.ComponentModel
 Imports System.Threading
-Imports System.Xml
 Imports Braretix.Gpl.Network.Data.NLight
 
 Namespace Model.Configuration.IP.NLight.Import
@@ -22,23 +21,20 @@ Namespace Model.Configuration.IP.NLight.Import
                 cancellationToken.ThrowIfCancellationRequested()
                 Result.RemainingObjectsToImport.Remove(info)
 
-                Dim doc As New XmlDocument()
-                doc.LoadXml(RequestConfigurationXml(String.Format("protocols/nlight/devices/{0}?&encode=xml&$expand=*($levels=1)", info.Identifier)))
-                Dim node As XmlNode = doc.SelectSingleNode("//NLightDevice")
-                If node Is Nothing Then
-                    ' The device does not know this device.
-                    Result.NotImportedObjects.Add(info)
-                    Continue For
-                End If
-
+                Dim xml = RequestConfigurationXml(String.Format(NLightResourceHelper.DeviceConfigurationUri, info.Identifier))
                 Dim resource = Project.ResourceManager.GetResources(Of NLightDeviceResource)(True).FirstOrDefault(Function(r) String.Equals(r.UniqueIdentifier.Value, info.Identifier, StringComparison.OrdinalIgnoreCase))
                 Dim created As Boolean = resource Is Nothing
                 If created Then
                     resource = DirectCast(Project.ResourceManager.CreateNextResource(GetType(NLightDeviceResource)), NLightDeviceResource)
                 End If
-                Dim reader As New NLightDeviceResourceXmlReader() With {.ObjectToRead = resource}
-                reader.ReadFromXmlNode(node, New NLightDeviceXmlReadOptions() With {.AllowModelChanges = created})
-                Result.ImportedObjects.Add(info)
+
+                If NLightResourceHelper.ReadNLightDeviceResourceFromXml(resource, xml, New NLightDeviceXmlReadOptions() With {.AllowModelChanges = created}) Then
+                    Result.ImportedObjects.Add(info)
+                Else
+                    ' The device does not know this device.
+                    If created Then resource.Delete()
+                    Result.NotImportedObjects.Add(info)
+                End If
             Next
         End Sub
 

@@ -1,6 +1,5 @@
 Imports System.ComponentModel
 Imports System.Threading
-Imports System.Xml
 Imports Braretix.Gpl.Network.Data.NLight
 
 Namespace Model.Configuration.IP.NLight.Import
@@ -22,23 +21,20 @@ Namespace Model.Configuration.IP.NLight.Import
                 cancellationToken.ThrowIfCancellationRequested()
                 Result.RemainingObjectsToImport.Remove(info)
 
-                Dim doc As New XmlDocument()
-                doc.LoadXml(RequestConfigurationXml(String.Format("protocols/nlight/profiles/{0}?&encode=xml&$expand=*($levels=1)", info.Identifier)))
-                Dim node As XmlNode = doc.SelectSingleNode("//NLightProfile")
-                If node Is Nothing Then
-                    ' The device does not know this profile.
-                    Result.NotImportedObjects.Add(info)
-                    Continue For
-                End If
-
+                Dim xml = RequestConfigurationXml(String.Format(NLightResourceHelper.ProfileConfigurationUri, info.Identifier))
                 Dim resource = Project.ResourceManager.GetResources(Of NLightProfileResource)(True).FirstOrDefault(Function(r) String.Equals(r.UniqueIdentifier.Value, info.Identifier, StringComparison.OrdinalIgnoreCase))
                 Dim created As Boolean = resource Is Nothing
                 If created Then
                     resource = DirectCast(Project.ResourceManager.CreateNextResource(GetType(NLightProfileResource)), NLightProfileResource)
                 End If
-                Dim reader As New NLightProfileResourceXmlReader() With {.ObjectToRead = resource}
-                reader.ReadFromXmlNode(node)
-                Result.ImportedObjects.Add(info)
+
+                If NLightResourceHelper.ReadNLightProfileResourceFromXml(resource, xml) Then
+                    Result.ImportedObjects.Add(info)
+                Else
+                    ' The device does not know this profile.
+                    If created Then resource.Delete()
+                    Result.NotImportedObjects.Add(info)
+                End If
             Next
         End Sub
 
