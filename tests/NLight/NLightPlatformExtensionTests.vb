@@ -1,4 +1,7 @@
+Imports Braretix.Gpl.Model
 Imports Braretix.Gpl.Model.Configuration.IP.NLight
+Imports Braretix.Gpl.Model.Platforms
+Imports Braretix.Gpl.Model.Platforms.IP
 Imports Braretix.Gpl.Model.Platforms.IP.NLight
 Imports Braretix.Gpl.Network.Data.NLight
 
@@ -17,6 +20,26 @@ Public Class NLightPlatformExtensionTests
         Dim template As New Xml.XmlDocument()
         template.LoadXml(extension.GetDeviceTemplateExtension())
         Assert.NotNull(template.SelectSingleNode("/DeviceTemplates/DeviceTemplate"))
+    End Sub
+
+    <Fact>
+    Public Sub BuildingAnIPProjectWarnsOfChannelsMixingTheFirstBridgeAndSpecificBridges()
+        Platform.RegisterPlatformExtension(GetType(IPPlatform), GetType(NLightPlatformExtension))
+        Dim ipPlatform As New IPPlatform(New Braretix.Network.Data.DynamicDevice(), Nothing)
+        Dim project As New Project()
+        project.SetDevicePlatform(ipPlatform)
+        ' Channel 2 (index 1) uses the first bridge, channel 1 a specific bridge.
+        For Each gateway In {NLightChannelGatewayType.First, NLightChannelGatewayType.SpecificBridge}
+            Dim channel = DirectCast(project.ResourceManager.CreateNextResource(GetType(NLightChannelResource), Nothing, String.Empty, True), NLightChannelResource)
+            project.ResourceManager.AddResourceInfo(channel)
+            channel.GatewayType.Value = gateway
+            If gateway = NLightChannelGatewayType.First Then project.ResourceManager.ChangeResourceIndex(channel, 1)
+        Next
+
+        Dim compiler = ipPlatform.CreateCompiler()
+        compiler.CompileProject(project)
+
+        Assert.Equal(1, compiler.Output.Errors.Where(Function(e) e.Severity = Compilation.ErrorSeverity.Warning AndAlso e.Message.Contains("'First bridge'")).Count())
     End Sub
 
     <Fact>

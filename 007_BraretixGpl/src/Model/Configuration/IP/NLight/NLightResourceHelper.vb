@@ -204,7 +204,9 @@ Namespace Model.Configuration.IP.NLight
 #Region "Profiles"
 
         Public Shared Function CreateNLightProfileResource(resourceManager As ResourceManager) As NLightProfileResource
-            Return DirectCast(resourceManager.CreateNextResource(GetType(NLightProfileResource)), NLightProfileResource)
+            Dim resource = DirectCast(resourceManager.CreateNextResource(GetType(NLightProfileResource), Nothing, String.Empty, True), NLightProfileResource)
+            resourceManager.AddResourceInfo(resource)
+            Return resource
         End Function
 
         ''' <summary>

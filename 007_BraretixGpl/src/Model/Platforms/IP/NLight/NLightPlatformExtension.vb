@@ -1,5 +1,6 @@
 Imports Braretix.Gpl.Model.Compilation.IP.NLight
 Imports Braretix.Gpl.Model.Configuration.IP.NLight
+Imports Braretix.Gpl.Model.Compilation.Tasks.IP.NLight
 
 Namespace Model.Platforms.IP.NLight
 
@@ -24,6 +25,22 @@ Namespace Model.Platforms.IP.NLight
                     SupportedResourceTypes.Add(resourceType)
                 End If
             Next
+        End Sub
+
+        ''' <summary>
+        ''' Before a build, the nLight resources are synchronized with the device and the channels'
+        ''' bridges checked.
+        ''' </summary>
+        Public Overrides Sub OnCompilerCreated(compiler As Compilation.IP.IPProjectCodeCompiler)
+            compiler.PreBuildTasks.Add(New NLightSynchronizationBuildTask(Platform))
+            compiler.PreBuildTasks.Add(New NLightChannelBuildTask(Platform))
+        End Sub
+
+        ''' <summary>
+        ''' Before a send, the nLight resources are synchronized again.
+        ''' </summary>
+        Public Overrides Sub AddOutputSenderTasks(sender As Compilation.OutputSender)
+            sender.PreSendTasks.Add(New NLightSynchronizationSendTask(Platform))
         End Sub
 
         ''' <summary>

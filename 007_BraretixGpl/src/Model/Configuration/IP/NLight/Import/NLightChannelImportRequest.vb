@@ -25,7 +25,8 @@ Namespace Model.Configuration.IP.NLight.Import
                 Dim resource = Project.ResourceManager.GetResources(Of NLightChannelResource)(True).FirstOrDefault(Function(r) String.Equals(r.UniqueId.Value, info.UniqueId, StringComparison.OrdinalIgnoreCase))
                 Dim created As Boolean = resource Is Nothing
                 If created Then
-                    resource = DirectCast(Project.ResourceManager.CreateNextResource(GetType(NLightChannelResource)), NLightChannelResource)
+                    resource = DirectCast(Project.ResourceManager.CreateNextResource(GetType(NLightChannelResource), Nothing, String.Empty, True), NLightChannelResource)
+                    Project.ResourceManager.AddResourceInfo(resource)
                 End If
 
                 If NLightResourceHelper.ReadNLightChannelResourceFromXml(resource, xml, New NLightChannelXmlReadOptions() With {.AllowTypeChanges = created, .AllowGatewayTypeChanges = created}) Then

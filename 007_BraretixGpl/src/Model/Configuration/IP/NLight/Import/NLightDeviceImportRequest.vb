@@ -25,7 +25,8 @@ Namespace Model.Configuration.IP.NLight.Import
                 Dim resource = Project.ResourceManager.GetResources(Of NLightDeviceResource)(True).FirstOrDefault(Function(r) String.Equals(r.UniqueIdentifier.Value, info.Identifier, StringComparison.OrdinalIgnoreCase))
                 Dim created As Boolean = resource Is Nothing
                 If created Then
-                    resource = DirectCast(Project.ResourceManager.CreateNextResource(GetType(NLightDeviceResource)), NLightDeviceResource)
+                    resource = DirectCast(Project.ResourceManager.CreateNextResource(GetType(NLightDeviceResource), Nothing, String.Empty, True), NLightDeviceResource)
+                    Project.ResourceManager.AddResourceInfo(resource)
                 End If
 
                 If NLightResourceHelper.ReadNLightDeviceResourceFromXml(resource, xml, New NLightDeviceXmlReadOptions() With {.AllowModelChanges = created}) Then

@@ -25,7 +25,8 @@ Namespace Model.Configuration.IP.NLight.Import
                 Dim resource = Project.ResourceManager.GetResources(Of NLightProfileResource)(True).FirstOrDefault(Function(r) String.Equals(r.UniqueIdentifier.Value, info.Identifier, StringComparison.OrdinalIgnoreCase))
                 Dim created As Boolean = resource Is Nothing
                 If created Then
-                    resource = DirectCast(Project.ResourceManager.CreateNextResource(GetType(NLightProfileResource)), NLightProfileResource)
+                    resource = DirectCast(Project.ResourceManager.CreateNextResource(GetType(NLightProfileResource), Nothing, String.Empty, True), NLightProfileResource)
+                    Project.ResourceManager.AddResourceInfo(resource)
                 End If
 
                 If NLightResourceHelper.ReadNLightProfileResourceFromXml(resource, xml) Then
