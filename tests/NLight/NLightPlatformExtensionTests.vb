@@ -24,10 +24,15 @@ Public Class NLightPlatformExtensionTests
 
     <Fact>
     Public Sub BuildingAnIPProjectWarnsOfChannelsMixingTheFirstBridgeAndSpecificBridges()
-        Platform.RegisterPlatformExtension(GetType(IPPlatform), GetType(NLightPlatformExtension))
+        ' As NLightApplicationExtension registers it; the IP templates are read again to take in nLight's.
+        If Not Platform.GetExtensionsForPlatformType(GetType(IPPlatform)).Contains(GetType(NLightPlatformExtension)) Then
+            Platform.RegisterPlatformExtension(GetType(IPPlatform), GetType(NLightPlatformExtension))
+        End If
+        IPDeviceTemplateManager.Instance.ReloadTemplates()
         Dim ipPlatform As New IPPlatform(New Braretix.Network.Data.DynamicDevice(), Nothing)
         Dim project As New Project()
         project.SetDevicePlatform(ipPlatform)
+        Assert.True(ipPlatform.SupportsRequirement("Template:NLightChannel"))
         ' Channel 2 (index 1) uses the first bridge, channel 1 a specific bridge.
         For Each gateway In {NLightChannelGatewayType.First, NLightChannelGatewayType.SpecificBridge}
             Dim channel = DirectCast(project.ResourceManager.CreateNextResource(GetType(NLightChannelResource), Nothing, String.Empty, True), NLightChannelResource)
