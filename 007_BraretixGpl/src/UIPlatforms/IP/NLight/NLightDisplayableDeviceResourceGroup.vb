@@ -505,7 +505,7 @@ Public Class NLightDisplayableDeviceResourceGroup
                     Sub(selectedObjects As List(Of Object))
                         ' Closing the dialog with nothing selected starts no import.
                         If selectedObjects.Count > 0 Then
-                            importWorker.ImportAsync(New NLightDeviceImportRequest(Me.ResourceManager.Project, selectedObjects.Cast(Of NLightDeviceInfo), GplApplication.UIPlatform.ResourcesTreeDisplayer))
+                            importWorker.ImportAsync(New NLightDeviceImportRequest(Me.ResourceManager.Project, selectedObjects.Cast(Of NLightDeviceInfo), DirectCast(DirectCast(Me.TreeManager, IPResourceConfigurationManager).Application.UIPlatform, IPUIPlatform).ResourcesTreeDisplayer))
                         End If
                     End Sub
                 selectionForm.Owner = DirectCast(DirectCast(Me.TreeManager, IPResourceConfigurationManager).Application.UIPlatform, IPUIPlatform).ResourcesTreeDisplayer
@@ -537,7 +537,7 @@ Public Class NLightDisplayableDeviceResourceGroup
                 If Not Me.TreeManager.InBatchUpdate Then
                     Me.TreeManager.NotifyBatchUpdateStarted(EventArgs.Empty)
                 End If
-            Case NLightImportWorkerState.Ready
+            Case NLightImportWorkerState.Idle
                 If Me.TreeManager.InBatchUpdate Then
                     Me.TreeManager.NotifyBatchUpdateFinished(EventArgs.Empty)
                 End If

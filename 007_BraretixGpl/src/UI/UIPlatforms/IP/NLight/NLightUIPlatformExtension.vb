@@ -176,8 +176,8 @@ Partial Public Class NLightUIPlatformExtension
 						ObjectType.MultiStateValue
 						' Single Command.
 						shortObjectNameMenuItem.SubActions.Add(New ObjectResourceActionInfo(
-																			   ObjectCommand.Set,
-																			   ObjectTypes.All,
+																			   ObjectCommand.SetValue,
+																			   ObjectTypes.ObjectValueType,
 																			   Nothing,
 																			   AddressOf OnSetBacnetObjectValue,
 																			   keyValue.Key,
@@ -188,7 +188,7 @@ Partial Public Class NLightUIPlatformExtension
 						' Override Command.
 						shortObjectNameMenuItem.SubActions.Add(New ObjectResourceActionInfo(
 																			   ObjectCommand.Override,
-																			   ObjectTypes.All,
+																			   ObjectTypes.ObjectValueType,
 																			   Nothing,
 																			   AddressOf OnOverrideBacnetObjectValue,
 																			   keyValue.Key,
@@ -199,7 +199,7 @@ Partial Public Class NLightUIPlatformExtension
 						' Auto Command.
 						shortObjectNameMenuItem.SubActions.Add(New ObjectResourceActionInfo(
 																			   ObjectCommand.Auto,
-																			   ObjectTypes.All,
+																			   ObjectTypes.ObjectValueType,
 																			   Nothing,
 																			   AddressOf OnAutoBacnetObjectValue,
 																			   keyValue.Key,
@@ -305,7 +305,7 @@ Partial Public Class NLightUIPlatformExtension
 	End Sub
 
 	Private Sub SetupNLightDeviceObject(displayableResource As DisplayableResource)
-		displayableResource.SupportsDelete = True
+		displayableResource.SupportsRemove = True
 		displayableResource.Actions.Add(New DisplayableObjectAction(
 										AddNLightDevicePointActionName,
 										AddNLightDevicePointActionText,
@@ -339,7 +339,7 @@ Partial Public Class NLightUIPlatformExtension
 	End Sub
 
 	Private Sub SetupNLightProfileObject(displayableResource As DisplayableResource)
-		displayableResource.SupportsDelete = True
+		displayableResource.SupportsRemove = True
 
 		displayableResource.ImageAttributes.Insert(0, New DisplayableObjectImageAttribute("NotInSync", _NotInSyncImage, AddressOf ShouldDisplayNotInSyncImageAttribute))
 		displayableResource.RefreshTriggerProperties.Add(CType(displayableResource.Resource, INLightResource).InSyncStatusProperty)
@@ -348,7 +348,7 @@ Partial Public Class NLightUIPlatformExtension
 	Private Sub SetupNLightBacnetObject(displayableResource As DisplayableResource)
 		' BACnet objects that belong to a profile cannot be deleted from the tree. No BACnet
 		' object can be renamed.
-		displayableResource.SupportsDelete = TypeOf displayableResource.Resource IsNot NLightProfileBacnetObjectResource
+		displayableResource.SupportsRemove = TypeOf displayableResource.Resource IsNot NLightProfileBacnetObjectResource
 		displayableResource.AllowRename = False
 
 		displayableResource.ImageAttributes.Insert(0, New DisplayableObjectImageAttribute("NotInSync", _NotInSyncImage, AddressOf ShouldDisplayNotInSyncImageAttribute))
@@ -356,7 +356,7 @@ Partial Public Class NLightUIPlatformExtension
 	End Sub
 
 	Private Sub SetupNLightChannelObject(displayableResource As DisplayableResource)
-		displayableResource.SupportsDelete = True
+		displayableResource.SupportsRemove = True
 
 		displayableResource.ImageAttributes.Insert(0, New DisplayableObjectImageAttribute("NotInSync", _NotInSyncImage, AddressOf ShouldDisplayNotInSyncImageAttribute))
 		displayableResource.RefreshTriggerProperties.Add(CType(displayableResource.Resource, INLightResource).InSyncStatusProperty)
