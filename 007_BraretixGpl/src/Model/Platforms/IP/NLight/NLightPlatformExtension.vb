@@ -1,5 +1,6 @@
 Imports Braretix.Gpl.Model.Compilation.IP.NLight
 Imports Braretix.Gpl.Model.Configuration.IP.NLight
+Imports Braretix.Gpl.Model.Compilation.Tasks.IP.NLight
 
 Namespace Model.Platforms.IP.NLight
 
@@ -25,6 +26,33 @@ Namespace Model.Platforms.IP.NLight
                 End If
             Next
         End Sub
+
+        ''' <summary>
+        ''' Before a build, the nLight resources are synchronized with the device and the channels'
+        ''' bridges checked.
+        ''' </summary>
+        Public Overrides Sub OnCompilerCreated(compiler As Compilation.IP.IPProjectCodeCompiler)
+            compiler.PreBuildTasks.Add(New NLightSynchronizationBuildTask(Platform))
+            compiler.PreBuildTasks.Add(New NLightChannelBuildTask(Platform))
+        End Sub
+
+        ''' <summary>
+        ''' Before a send, the nLight resources are synchronized again.
+        ''' </summary>
+        Public Overrides Sub AddOutputSenderTasks(sender As Compilation.OutputSender)
+            sender.PreSendTasks.Add(New NLightSynchronizationSendTask(Platform))
+        End Sub
+
+        ''' <summary>
+        ''' The device templates nLight adds, embedded as Braretix.Gpl.NLightDeviceTemplate.xml.
+        ''' </summary>
+        Public Overrides Function GetDeviceTemplateExtension() As String
+            Using templateStream As IO.Stream = System.Reflection.Assembly.GetExecutingAssembly().GetManifestResourceStream("Braretix.Gpl.NLightDeviceTemplate.xml")
+                Dim res() As Byte = New Byte(CInt(templateStream.Length) - 1) {}
+                templateStream.Read(res, 0, res.Length)
+                Return System.Text.Encoding.ASCII.GetString(res)
+            End Using
+        End Function
 
     End Class
 
