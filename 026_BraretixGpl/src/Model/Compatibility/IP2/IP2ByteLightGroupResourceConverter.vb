@@ -39,8 +39,8 @@ Namespace Model.Compatibility.IP2
             ' The alarm is rebuilt as a new BacnetIPAlarm, the IP alarm type, and the source
             ' values are copied into it.
             ruleHandlers.AddHandler("Alarm", Sub(fromRes, toRes)
-                                                 res.Alarm.Value = New BacnetIPAlarm()
-                                                 fromRes.Alarm.Value.CopyTo(res.Alarm.Value)
+                                                 res.AlarmProperty.Value = New BacnetIPAlarm()
+                                                 fromRes.AlarmProperty.Value.CopyTo(res.AlarmProperty.Value)
                                              End Sub)
 
             AdvancedResourceCopyRule.CopyResource(fromResource, res, False, ruleHandlers)
@@ -55,8 +55,8 @@ Namespace Model.Compatibility.IP2
             ruleHandlers.AddHandler("Alarm", Sub(fromRes, toRes)
                                                  ' IP2 groups hold a BacnetIPAnalogAlarm, so that
                                                  ' type is created here instead.
-                                                 res.Alarm.Value = New BacnetIPAnalogAlarm()
-                                                 fromRes.Alarm.Value.CopyTo(res.Alarm.Value)
+                                                 res.AlarmProperty.Value = New BacnetIPAnalogAlarm()
+                                                 fromRes.AlarmProperty.Value.CopyTo(res.AlarmProperty.Value)
                                              End Sub)
 
             AdvancedResourceCopyRule.CopyResource(fromResource, res, False, ruleHandlers)

@@ -29,7 +29,7 @@ Namespace Configuration.IP2.ByteLight.ChangeDetection
                     NumericPrecisionAttribute.GetNumberOfDecimals(byteLightGroup.CovIncrement)))
             ' If the alarm is not a BacnetIPAnalogAlarm, the limit rules are still added, but the
             ' precision lookup receives Nothing.
-            Dim alarm = TryCast(byteLightGroup.Alarm.Value, BacnetIPAnalogAlarm)
+            Dim alarm = TryCast(byteLightGroup.AlarmProperty.Value, BacnetIPAnalogAlarm)
             diffAnalyzer.Rules.Add(
                 New JsonDiffFloatCompareRule(
                     New JsonDiffRegExPath("\.high-limit$"),

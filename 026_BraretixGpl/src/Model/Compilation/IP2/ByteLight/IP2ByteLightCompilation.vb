@@ -32,15 +32,15 @@ Namespace Model.Compilation.IP2.ByteLight
 
                 ' Any mode other than Write is handled as a read of an output port.
                 Select Case generationMode
-                    Case InstructionGenerationMode.Write
+                    Case InstructionGenerationMode.WriteValue
                         Select Case True
                             Case port Is lightin1host.InputInput
                                 ' The index is pushed last, so it sits on top of the stack when
                                 ' the write instruction runs.
-                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushConst, "Push " & index0 & " to specify the index of the element to write.", New IPDataParameter(index0)))
+                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & index0 & " to specify the index of the element to write.", New IPDataParameter(index0)))
                                 ' Only the Input port uses the priority-aware write. The other
                                 ' inputs use the plain write.
-                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.ByteLightWriteWithPriority, "Write the Input value.", New LiteralParameter(198, 2)))
+                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PopDeviceWithPriority, "Write the Input value.", New LiteralParameter(198, 2)))
                             Case port Is lightin1host.PriorityInput
                                 ' The priority port emits no code of its own. It only reports an
                                 ' error on the Input port when Input is left unconnected.
@@ -48,68 +48,68 @@ Namespace Model.Compilation.IP2.ByteLight
                                     compiler.Output.AddError(node.Block, Nothing, lightin1host.InputInput, lightin1host.Document, "Input port must also be connected when priority port is connected", ErrorSeverity.Error)
                                 End If
                             Case port Is lightin1host.AlarmLowLimitInput
-                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushConst, "Push " & index0 & " to specify the index of the element to read.", New IPDataParameter(index0)))
-                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.ByteLightWrite, "Write the AlarmLowLimit Input", New LiteralParameter(290, 2)))
+                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & index0 & " to specify the index of the element to read.", New IPDataParameter(index0)))
+                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PopDevice, "Write the AlarmLowLimit Input", New LiteralParameter(290, 2)))
                             Case port Is lightin1host.AlarmHighLimitInput
-                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushConst, "Push " & index0 & " to specify the index of the element to read.", New IPDataParameter(index0)))
-                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.ByteLightWrite, "Write the AlarmHighLimit Input", New LiteralParameter(289, 2)))
+                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & index0 & " to specify the index of the element to read.", New IPDataParameter(index0)))
+                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PopDevice, "Write the AlarmHighLimit Input", New LiteralParameter(289, 2)))
                             Case port Is lightin1host.AlarmDeadbandInput
-                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushConst, "Push " & index0 & " to specify the index of the element to read.", New IPDataParameter(index0)))
-                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.ByteLightWrite, "Write the AlarmDeadband Input", New LiteralParameter(291, 2)))
+                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & index0 & " to specify the index of the element to read.", New IPDataParameter(index0)))
+                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PopDevice, "Write the AlarmDeadband Input", New LiteralParameter(291, 2)))
                             Case port Is lightin1host.TriggerTrendLogInput
                                 ' The same resource is cast to BacnetIPObjectResource here, so a
                                 ' resource of another type makes DirectCast throw
                                 ' InvalidCastException.
                                 IPCompilation.GenerateTriggerTrendLogInstructions(compiler, node, port, DirectCast(lightin1host.IndexProperty.Resource, BacnetIPObjectResource).GetTrendLogResource)
                             Case port Is lightin1host.TriggerBroadcastInput
-                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushConst, "Push " & index0 & " to specify the index of the element to write.", New IPDataParameter(index0)))
-                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.ByteLightWrite, "Writes the hardware output value broadcast trigger", New LiteralParameter(203, 2)))
+                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & index0 & " to specify the index of the element to write.", New IPDataParameter(index0)))
+                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PopDevice, "Writes the hardware output value broadcast trigger", New LiteralParameter(203, 2)))
                             Case port Is lightin1host.AlarmInhibitInput
-                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushConst, "Push " & index0 & " to specify the index of the element to write.", New IPDataParameter(index0)))
-                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.ByteLightWrite, "Writes the bytelight group alarm inhibit value", New LiteralParameter(205, 2)))
+                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & index0 & " to specify the index of the element to write.", New IPDataParameter(index0)))
+                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PopDevice, "Writes the bytelight group alarm inhibit value", New LiteralParameter(205, 2)))
                         End Select
                     Case Else
                         Select Case True
                             Case port Is lightin1host.OutOutput
-                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushConst, "Push " & index0 & " to specify the index of the element to read.", New IPDataParameter(index0)))
-                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.ByteLightRead, "Read the Output value.", New LiteralParameter(198, 2)))
+                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & index0 & " to specify the index of the element to read.", New IPDataParameter(index0)))
+                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the Output value.", New LiteralParameter(198, 2)))
                             Case port Is lightin1host.NumberOutput
                                 ' Number is a compile-time constant built from the block's Index
                                 ' plus one, not the resource instance, and nothing is read from
                                 ' the controller.
-                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushConst, "Push " & lightin1host.Index + 1 & " to specify the index for the Number output.", New IPDataParameter(lightin1host.Index + 1)))
+                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & lightin1host.Index + 1 & " to specify the index for the Number output.", New IPDataParameter(lightin1host.Index + 1)))
                             Case port Is lightin1host.OutOfServiceOutput
                                 ' Each status bit is read as flags shifted right by the bit
                                 ' position and then ANDed with 1. For flags 10 (binary 1010),
                                 ' OutOfService gives (10 >> 3) And 1 = 1.
-                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushConst, "Push " & index0 & " to specify the index of the element to read.", New IPDataParameter(index0)))
-                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.ByteLightRead, "Read the StatusFlags of the Hardware Output", New LiteralParameter(199, 2)))
-                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushConst, "Push " & 3 & " to specify the number of bits to shift.", New IPDataParameter(3)))
-                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.LogicalShiftRight, "Shift the flags to read the OutOfService"))
-                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushConst, "Push 1 to mask the bit.", New IPDataParameter(1)))
+                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & index0 & " to specify the index of the element to read.", New IPDataParameter(index0)))
+                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the StatusFlags of the Hardware Output", New LiteralParameter(199, 2)))
+                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & 3 & " to specify the number of bits to shift.", New IPDataParameter(3)))
+                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.BitShiftRight, "Shift the flags to read the OutOfService"))
+                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push 1 to mask the bit.", New IPDataParameter(1)))
                                 compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.BitwiseAnd, "Mask the bit."))
                             Case port Is lightin1host.ReliabilityOutput
-                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushConst, "Push " & index0 & " to specify the index of the element to read.", New IPDataParameter(index0)))
-                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.ByteLightRead, "Read the Reliability of the Hardware Output", New LiteralParameter(201, 2)))
+                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & index0 & " to specify the index of the element to read.", New IPDataParameter(index0)))
+                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the Reliability of the Hardware Output", New LiteralParameter(201, 2)))
                             Case port Is lightin1host.FaultOutput
-                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushConst, "Push " & index0 & " to specify the index of the element to read.", New IPDataParameter(index0)))
-                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.ByteLightRead, "Read the StatusFlags of the Hardware Output", New LiteralParameter(199, 2)))
+                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & index0 & " to specify the index of the element to read.", New IPDataParameter(index0)))
+                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the StatusFlags of the Hardware Output", New LiteralParameter(199, 2)))
                                 ' Fault is bit 1. With flags 10, (10 >> 1) And 1 = 1.
-                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushConst, "Push " & 1 & " to specify the number of bits to shift.", New IPDataParameter(1)))
-                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.LogicalShiftRight, "Shift the flags to read the Fault"))
-                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushConst, "Push 1 to mask the bit.", New IPDataParameter(1)))
+                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & 1 & " to specify the number of bits to shift.", New IPDataParameter(1)))
+                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.BitShiftRight, "Shift the flags to read the Fault"))
+                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push 1 to mask the bit.", New IPDataParameter(1)))
                                 compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.BitwiseAnd, "Mask the bit."))
                             Case port Is lightin1host.PriorityOutput
-                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushConst, "Push " & index0 & " to specify the index of the element to read.", New IPDataParameter(index0)))
-                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.ByteLightRead, "Read the Priority value.", New LiteralParameter(202, 2)))
+                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & index0 & " to specify the index of the element to read.", New IPDataParameter(index0)))
+                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the Priority value.", New LiteralParameter(202, 2)))
                             Case port Is lightin1host.InAlarmOutput
-                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushConst, "Push " & index0 & " to specify the index of the element to read.", New IPDataParameter(index0)))
-                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.ByteLightRead, "Read the StatusFlags of the ByteLight Group", New LiteralParameter(199, 2)))
+                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & index0 & " to specify the index of the element to read.", New IPDataParameter(index0)))
+                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the StatusFlags of the ByteLight Group", New LiteralParameter(199, 2)))
                                 ' InAlarm is bit 0, so a shift of 0 leaves the flags unchanged and
                                 ' the mask alone picks the bit. With flags 10 the result is 0.
-                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushConst, "Push " & 0 & " to specify the number of bits to shift.", New IPDataParameter(0)))
-                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.LogicalShiftRight, "Shift the flags to read the InAlarm"))
-                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushConst, "Push 1 to mask the bit.", New IPDataParameter(1)))
+                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & 0 & " to specify the number of bits to shift.", New IPDataParameter(0)))
+                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.BitShiftRight, "Shift the flags to read the InAlarm"))
+                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push 1 to mask the bit.", New IPDataParameter(1)))
                                 compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.BitwiseAnd, "Mask the bit."))
                         End Select
                 End Select

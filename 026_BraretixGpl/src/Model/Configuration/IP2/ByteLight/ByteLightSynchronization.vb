@@ -109,7 +109,7 @@ Namespace Model.Configuration.IP2.ByteLight
                 propertyAttributes.AddAttribute(typedContainer.CovPeriod, New JsonPropertyNameAttribute("cov-max-send-time"))
                 propertyAttributes.AddAttribute(typedContainer.CovIncrement, New JsonPropertyNameAttribute("cov-increment"))
                 propertyAttributes.AddAttribute(typedContainer.DefaultValue, New JsonPropertyNameAttribute("default-value"))
-                propertyAttributes.AddAttribute(typedContainer.Alarm, New JsonPropertyNameAttribute("alarm"))
+                propertyAttributes.AddAttribute(typedContainer.AlarmProperty, New JsonPropertyNameAttribute("alarm"))
             End If
 
         End Sub

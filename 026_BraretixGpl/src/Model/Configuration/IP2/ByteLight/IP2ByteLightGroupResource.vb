@@ -202,7 +202,7 @@ Namespace Model.Configuration.IP2.ByteLight
             End Get
         End Property
 
-        Public ReadOnly Property ConfigurationDataHandler As IP2ResourceConfigurationDataHandler Implements IConfigurable.ConfigurationDataHandler
+        Public ReadOnly Property ConfigurationDataHandler As IP2ResourceConfigurationDataHandler Implements IIP2ResourceConfigurationDataHandlerProvider.ConfigurationDataHandler
             Get
                 Return m_ConfigurationDataHandler
             End Get
@@ -292,7 +292,7 @@ Namespace Model.Configuration.IP2.ByteLight
         ''' <summary>
         ''' Create all the requests to delete the configuration of the resource on the IP2 platform.
         ''' </summary>
-        Public Function ProvideDeleteRequests() As List(Of IP2ConfigurationRequest)
+        Public Function ProvideDeleteRequests() As List(Of IP2ConfigurationRequest) Implements IIP2ConfigurationRequestProvider.ProvideDeleteRequests
             Dim requests As New List(Of IP2ConfigurationRequest)
 
             Dim request = CreateDeviceConfigurationDeleteRequest()
@@ -315,7 +315,7 @@ Namespace Model.Configuration.IP2.ByteLight
         Public Sub SetupAtriusBacnetBinding(binding As ControlElementBinding)
             ' Element A is the Atrius path and element B is the BACnet path, so Atrius is the
             ' initial source.
-            binding.InitDirection.Value = BindingSynchronizationDirection.AToB
+            binding.InitDirection.Value = BindingSynchronizationDirection.FromAToB
 
             binding.ElementA.Value = GetAtriusBindingPath()
             binding.ElementB.Value = GetBacnetBindingPath()
@@ -382,7 +382,7 @@ Namespace Model.Configuration.IP2.ByteLight
 
         Protected Overrides Sub InitializeAlarmProperties()
             Properties.Add(New GenericProperty(Of BacnetIPAlarm)(Me, "Alarm", New BacnetIPAnalogAlarm))
-            Alarm.Value.SetResource(Me)
+            AlarmProperty.Value.SetResource(Me)
         End Sub
 
         ''' <summary>
@@ -433,8 +433,8 @@ Namespace Model.Configuration.IP2.ByteLight
         Public Function ProvideRuntimeObjects() As IP2RuntimeObjectCollection Implements IIP2RuntimeObjectsProvider.ProvideRuntimeObjects
             ' Runtime identifiers use ObjectInstance - 1, which is Index + 20000. For example,
             ' index 0 gives 20000.
-            Dim atriusRuntimeObject = CreateRuntimeObjectFromRequest(New IP2RuntimeObjectSimpleIdentifier(IP2RuntimeObjectType.ATRIUS_BIND, ObjectInstance - 1), "Atrius")
-            Dim bacnetRuntimeObject = CreateRuntimeObjectFromRequest(New IP2RuntimeObjectSimpleIdentifier(IP2RuntimeObjectType.WRITE_BACNET, ObjectInstance - 1), "WriteBacnet")
+            Dim atriusRuntimeObject = CreateRuntimeObjectFromRequest(New IP2RuntimeObjectSimpleIdentifier(IP2RuntimeObjectType.ByteLightGroup, ObjectInstance - 1), "Atrius")
+            Dim bacnetRuntimeObject = CreateRuntimeObjectFromRequest(New IP2RuntimeObjectSimpleIdentifier(IP2RuntimeObjectType.BacnetByteLightGroup, ObjectInstance - 1), "WriteBacnet")
             Return New IP2RuntimeObjectCollection({atriusRuntimeObject, bacnetRuntimeObject})
         End Function
 

@@ -43,7 +43,7 @@ Namespace Model.Platforms.IP2.ByteLight
         Public Overrides Function GetResourceTypeFromObjectIdentifier(identifier As ObjectIdentifier) As Type
             ' Bounds are exclusive, so 20001 to 20999. This matches ObjectInstance = Index + 1 +
             ' 20000 for indexes 0 to 998.
-            If identifier.ObjectType = ObjectType.Analog_Output AndAlso identifier.InstanceId > 20000 AndAlso identifier.InstanceId < 21000 Then
+            If identifier.ObjectType = ObjectType.AnalogOutput AndAlso identifier.InstanceId > 20000 AndAlso identifier.InstanceId < 21000 Then
                 Return GetType(Configuration.IP2.ByteLight.IP2ByteLightGroupResource)
             Else
                 Return Nothing

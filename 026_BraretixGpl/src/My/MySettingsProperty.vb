@@ -1,0 +1,14 @@
+Namespace My
+
+    <Global.Microsoft.VisualBasic.HideModuleNameAttribute(),  _
+     Global.System.Diagnostics.DebuggerNonUserCodeAttribute()>  _
+    Friend Module MySettingsProperty
+
+        <Global.System.ComponentModel.Design.HelpKeywordAttribute("My.Settings")>  _
+        Friend ReadOnly Property Settings() As Global.Braretix.Gpl.My.MySettings
+            Get
+                Return Global.Braretix.Gpl.My.MySettings.Default
+            End Get
+        End Property
+    End Module
+End Namespace
