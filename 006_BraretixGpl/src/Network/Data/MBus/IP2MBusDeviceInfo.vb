@@ -52,7 +52,7 @@ Namespace Network.Data.MBus
 			End Get
 		End Property
 
-		Public Property DiscoveryStatus As Braretix.Gpl.Model.Configuration.IP2.IP2RemoteDiscoveryStatus = Model.Configuration.IP2.IP2RemoteDiscoveryStatus.Identified
+		Public Property DiscoveryStatus As Braretix.Gpl.Model.Configuration.IP2.IP2RemoteDiscoveryStatus = Model.Configuration.IP2.IP2RemoteDiscoveryStatus.Unknown
 
 #End Region
 
@@ -185,7 +185,7 @@ Namespace Network.Data.MBus
 
 #Region " Properties "
 
-		Public Property DiscoveryStatus As Braretix.Gpl.Model.Configuration.IP2.IP2RemoteDiscoveryStatus = Model.Configuration.IP2.IP2RemoteDiscoveryStatus.Identified
+		Public Property DiscoveryStatus As Braretix.Gpl.Model.Configuration.IP2.IP2RemoteDiscoveryStatus = Model.Configuration.IP2.IP2RemoteDiscoveryStatus.Unknown
 
 		Public Overrides ReadOnly Property IsStandardVifSupported As Boolean
 			Get

@@ -475,16 +475,16 @@ Public Class IP2MBusPointInfoJsonReader
             ' is an error.
             Select Case value
                 Case "InstantaneousValue"
-                    ObjectToRead.FunctionField = MBusPointFunctionField.InstantaneousValue
+                    ObjectToRead.FunctionField = MBusPointFunctionField.InstantValue
 
                 Case "MaximumValue"
-                    ObjectToRead.FunctionField = MBusPointFunctionField.MaximumValue
+                    ObjectToRead.FunctionField = MBusPointFunctionField.Maximum
 
                 Case "MinimumValue"
-                    ObjectToRead.FunctionField = MBusPointFunctionField.MinimumValue
+                    ObjectToRead.FunctionField = MBusPointFunctionField.Minimum
 
                 Case "ErrorValue"
-                    ObjectToRead.FunctionField = MBusPointFunctionField.ErrorValue
+                    ObjectToRead.FunctionField = MBusPointFunctionField.Error
 
                 Case Else
                     errorMessage = $"Function value '{value}' is not a valid M-Bus function."

@@ -61,7 +61,7 @@ Namespace Model.Compatibility.IP2.MBus
 																   ' Unknown. Unit, AdditionalInfo and Multiplier are
 																   ' then reset to Unknown, 0 and 1.
 																   If fromPoint.IsStandardVifSelected AndAlso toPoint.IsStandardVifSupported = False Then
-																	   Dim vifEngUnit As Braretix.Network.Data.Units.EngineeringUnits = Braretix.Network.Data.Units.EngineeringUnits.Unknown
+																	   Dim vifEngUnit As Braretix.Network.Data.Units.EngineeringUnits = Braretix.Network.Data.Units.EngineeringUnits.NoUnits
 																	   Dim MBusUnitInfo = Model.Configuration.IP.MBus.MBusPointUnitManager.GetUnitInfo(fromPoint.Unit.Value)
 
 																	   If MBusUnitInfo IsNot Nothing Then
@@ -69,7 +69,7 @@ Namespace Model.Compatibility.IP2.MBus
 																	   End If
 
 																	   toPoint.VifeUnit.FastSetValue(vifEngUnit)
-																	   toPoint.Unit.FastSetValue(Braretix.Network.Data.Units.EngineeringUnits.Unknown)
+																	   toPoint.Unit.FastSetValue(Braretix.Network.Data.Units.EngineeringUnits.NoUnits)
 																	   toPoint.AdditionalInfo.FastSetValue(0)
 																	   toPoint.Multiplier.FastSetValue(1)
 																   End If
@@ -115,14 +115,14 @@ Namespace Model.Compatibility.IP2.MBus
 																   ' AdditionalInfo is left as copied in this
 																   ' direction.
 																   If toPoint.IsStandardVifSelected AndAlso fromPoint.IsStandardVifSupported = False Then
-																	   Dim toPointEngUnit As Braretix.Network.Data.Units.EngineeringUnits = Braretix.Network.Data.Units.EngineeringUnits.Unknown
+																	   Dim toPointEngUnit As Braretix.Network.Data.Units.EngineeringUnits = Braretix.Network.Data.Units.EngineeringUnits.NoUnits
 																	   Dim toPointUnitInfo = Model.Configuration.IP.MBus.MBusPointUnitManager.GetUnitInfo(CInt(fromPoint.VifeUnit.Value))
 
 																	   If toPointUnitInfo IsNot Nothing Then
 																		   toPointEngUnit = toPointUnitInfo.EngineeringUnitId
 																	   End If
 
-																	   toPoint.VifeUnit.FastSetValue(Braretix.Network.Data.Units.EngineeringUnits.Unknown)
+																	   toPoint.VifeUnit.FastSetValue(Braretix.Network.Data.Units.EngineeringUnits.NoUnits)
 																	   toPoint.Unit.FastSetValue(toPointEngUnit)
 																	   toPoint.Multiplier.FastSetValue(1)
 																   End If

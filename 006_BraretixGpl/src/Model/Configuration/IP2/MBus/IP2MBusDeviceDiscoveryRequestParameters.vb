@@ -71,9 +71,9 @@ Public Class IP2MBusDeviceDiscoveryRequestParametersJsonWriter
 		Else
 			Select Case True
 				Case prop Is ObjectToWrite.MeterLow
-					Return ObjectToWrite.DiscoveryMode.Value = Braretix.Gpl.Model.Configuration.IP.MBus.MBusDiscoveryMode.MeterId
+					Return ObjectToWrite.DiscoveryMode.Value = Braretix.Gpl.Model.Configuration.IP.MBus.MBusDiscoveryMode.Primary
 				Case prop Is ObjectToWrite.MeterHigh
-					Return ObjectToWrite.DiscoveryMode.Value = Braretix.Gpl.Model.Configuration.IP.MBus.MBusDiscoveryMode.MeterId
+					Return ObjectToWrite.DiscoveryMode.Value = Braretix.Gpl.Model.Configuration.IP.MBus.MBusDiscoveryMode.Primary
 				Case Else
 					Return True
 			End Select
@@ -206,10 +206,10 @@ Public Class IP2MBusDiscoveryManager
 				Logger.Trace($"WaitForDevicesDiscoveryToBeReady (waiting).")
 				Me.OnDiscoveryStateChanged(New Braretix.Gpl.Model.Configuration.IP.MBus.MBusDiscoveryStateChangedEventArgs With {
 					.Percentage = 0,
-					.State = Braretix.Gpl.Model.Configuration.IP.MBus.MBusDiscoverState.Discovering
+					.State = Braretix.Gpl.Model.Configuration.IP.MBus.MBusDiscoverState.InProgress
 					})
 
-				Task.Delay(1000, cancellationToken).GetAwaiter().GetResult()
+				System.Threading.Tasks.Task.Delay(1000, cancellationToken).GetAwaiter().GetResult()
 
 				isDone = Me.IsDevicesDiscoveryReady()
 				cancellationToken.ThrowIfCancellationRequested()
@@ -224,7 +224,7 @@ Public Class IP2MBusDiscoveryManager
 	''' MBusDeviceInfoType.
 	''' </summary>
 	Public Overrides Function IsDeviceDiscovered(deviceInfo As MBusDeviceInfo) As Boolean
-		Return DirectCast(deviceInfo, IP2MBusDeviceInfo).DiscoveryStatus = IP2RemoteDiscoveryStatus.Finished
+		Return DirectCast(deviceInfo, IP2MBusDeviceInfo).DiscoveryStatus = IP2RemoteDiscoveryStatus.Discovered
 	End Function
 
 	Public Overrides Function CreateDevicePointsDiscoveryParameters() As Braretix.Gpl.Model.Configuration.IP.MBus.MBusDevicePointsDiscoveryRequestParameters
@@ -238,7 +238,7 @@ Public Class IP2MBusDiscoveryManager
 	''' </summary>
 	Protected Overrides Function CreateStartPointsDiscoveryRequest(startParameters As Braretix.Gpl.Model.Configuration.IP.MBus.MBusDevicePointsDiscoveryRequestParameters, deviceInfo As Braretix.Gpl.Network.Data.MBus.MBusDeviceInfo) As Object
 		Dim discoveryParams = CreateDevicesDiscoveryParameters()
-		discoveryParams.DiscoveryMode.FastSetValue(Braretix.Gpl.Model.Configuration.IP.MBus.MBusDiscoveryMode.MeterId)
+		discoveryParams.DiscoveryMode.FastSetValue(Braretix.Gpl.Model.Configuration.IP.MBus.MBusDiscoveryMode.Primary)
 		discoveryParams.MeterLow.FastSetValue(deviceInfo.PrimaryAddress)
 		discoveryParams.MeterHigh.FastSetValue(deviceInfo.PrimaryAddress)
 
@@ -304,10 +304,10 @@ Public Class IP2MBusDiscoveryManager
 				Logger.Trace($"WaitForPointsDiscoveryToBeReady {deviceInfo.UniqueId} (waiting).")
 				Me.OnDiscoveryStateChanged(New Braretix.Gpl.Model.Configuration.IP.MBus.MBusDiscoveryStateChangedEventArgs With {
 					.Percentage = 0,
-					.State = Braretix.Gpl.Model.Configuration.IP.MBus.MBusDiscoverState.Discovering
+					.State = Braretix.Gpl.Model.Configuration.IP.MBus.MBusDiscoverState.InProgress
 					})
 
-				Task.Delay(1000, cancellationToken).GetAwaiter().GetResult()
+				System.Threading.Tasks.Task.Delay(1000, cancellationToken).GetAwaiter().GetResult()
 
 				isDone = Me.IsPointsDiscoveryReady(deviceInfo)
 				cancellationToken.ThrowIfCancellationRequested()
@@ -318,7 +318,7 @@ Public Class IP2MBusDiscoveryManager
 	End Sub
 
 	Public Overrides Function IsPointDiscovered(pointInfo As MBusPointInfo) As Boolean
-		Return DirectCast(pointInfo, IP2MBusPointInfo).DiscoveryStatus = IP2RemoteDiscoveryStatus.Finished
+		Return DirectCast(pointInfo, IP2MBusPointInfo).DiscoveryStatus = IP2RemoteDiscoveryStatus.Discovered
 	End Function
 
 	''' <summary>
@@ -348,7 +348,7 @@ Public Class IP2MBusDiscoveryManager
 			Logger.Debug($"GetJobState ID={jobId}: {jobState}")
 		Catch ex As Exception
 			DirectCast(jobState, Braretix.Gpl.Model.Configuration.IP.BacnetIPJobState).Progress.Value = 100
-			jobState.Status.Value = IP2JobStatus.Error
+			jobState.Status.Value = IP2JobStatus.Failed
 
 			Logger.Debug($"GetJobState ID={jobId} Exception.", ex)
 		End Try

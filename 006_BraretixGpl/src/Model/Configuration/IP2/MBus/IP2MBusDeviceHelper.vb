@@ -30,7 +30,7 @@ Public NotInheritable Class IP2MBusDeviceHelper
 
         ' The object name replaces the key only in secondary addressing; in primary mode the key
         ' set by the base helper is kept.
-        If resource.AddressingMode.Value = MBusDeviceAddressingMode.Secondary Then
+        If resource.AddressingMode.Value = MBusDeviceAddressingMode.Full Then
             info.Key = resource.ObjectName.Value()
         End If
 

@@ -41,7 +41,7 @@ Public Class IP2MBusDeviceResource
     End Property
 
     ''' <inheritdoc/>
-    Public ReadOnly Property IdentityFamily As String Implements IIdentityKeyDistribution.IdentityFamily
+    Public ReadOnly Property IdentityFamily As String Implements IIdentityKeyProvider.IdentityFamily
         Get
             ' The family is the runtime type name, so a subclass gets a family of its own.
             Return Me.GetType().Name
@@ -141,7 +141,7 @@ Public Class IP2MBusDeviceResource
     End Sub
 
     ''' <inheritdoc/>
-    Public Function ProvideWriteRequests() As List(Of IP2ConfigurationRequest)
+    Public Function ProvideWriteRequests() As List(Of IP2ConfigurationRequest) Implements IIP2ConfigurationRequestProvider.ProvideWriteRequests
         Dim writeConfigurationRequests = New List(Of IP2ConfigurationRequest)
 
         ' A Nothing request is left out, so the returned list may be empty.
@@ -154,7 +154,7 @@ Public Class IP2MBusDeviceResource
     End Function
 
     ''' <inheritdoc/>
-    Public Function ProvideReadRequests() As List(Of IP2ConfigurationRequest)
+    Public Function ProvideReadRequests() As List(Of IP2ConfigurationRequest) Implements IIP2ConfigurationRequestProvider.ProvideReadRequests
         Dim readConfigurationRequests = New List(Of IP2ConfigurationRequest)
 
         Dim configurationRequest = Me.CreateDeviceConfigurationReadRequest()
@@ -195,7 +195,7 @@ Public Class IP2MBusDeviceResource
     End Function
 
     ''' <inheritdoc/>
-    Public Function ProvideDeleteRequests() As List(Of IP2ConfigurationRequest)
+    Public Function ProvideDeleteRequests() As List(Of IP2ConfigurationRequest) Implements IIP2ConfigurationRequestProvider.ProvideDeleteRequests
         Dim deleteConfigurationRequests = New List(Of IP2ConfigurationRequest)
 
         Dim configurationRequest = Me.CreateDeviceConfigurationDeleteRequest()
@@ -255,7 +255,7 @@ Public Class IP2MBusDeviceResource
     ''' <inheritdoc/>
     Private Function ProvideRuntimeObjects() As IP2RuntimeObjectCollection Implements IIP2RuntimeObjectsProvider.ProvideRuntimeObjects
         ' The device runtime object comes first, followed by one object per point in list order.
-        Dim runtimeObjects = New IP2RuntimeObjectCollection({Me.CreateRuntimeObjectFromRequest(IP2RuntimeObjectType.M_BUS_DeviceWriteTimeInfo, "Write")})
+        Dim runtimeObjects = New IP2RuntimeObjectCollection({Me.CreateRuntimeObjectFromRequest(IP2RuntimeObjectType.MbusDevice, "Write")})
 
         Dim runtimeRootPath = Me.GetRuntimeObjectPathFromRequest("Write")
 
@@ -277,7 +277,7 @@ Public Class IP2MBusDeviceResource
     Public Overloads Function GetPointRuntimeObjectIdentifier(point As IP2MBusPoint) As IIP2RuntimeObjectIdentifier
         ' The runtime id combines the device Index with the point Id; GetPointIdFromRuntimeId
         ' takes it apart again with DecodeId.
-        Return New IP2RuntimeObjectModuleBasedIdentifier(IP2RuntimeObjectType.M_BUS_DevicePointWriteTimeInfo, Me.Index, point.Id.Value)
+        Return New IP2RuntimeObjectModuleBasedIdentifier(IP2RuntimeObjectType.MbusPoint, Me.Index, point.Id.Value)
     End Function
 
     Private Function GetPointRuntimeId(point As IIPPointComponent) As Integer Implements IIP2PointComponentRuntimeIdProvider.GetPointRuntimeId

@@ -82,7 +82,7 @@ Public Class IP2MBusDeviceResourceJsonWriter
         ' The secondary address is written only in secondary addressing; in primary mode it is
         ' left out of the JSON.
         If (prop Is Me.ObjectToWrite.SecondaryAddress) Then
-            Return (Me.ObjectToWrite.AddressingMode.Value() = MBusDeviceAddressingMode.Secondary)
+            Return (Me.ObjectToWrite.AddressingMode.Value() = MBusDeviceAddressingMode.Full)
         Else
             Return True
         End If
@@ -105,10 +105,10 @@ Public Class IP2MBusDeviceResourceJsonWriter
 
         ' Any mode other than Primary or Secondary is written as an empty string.
         Select Case Me.ObjectToWrite.AddressingMode.Value()
-            Case MBusDeviceAddressingMode.Primary
+            Case MBusDeviceAddressingMode.PrimaryAddress
                 addressingModeValueStr = "Primary"
 
-            Case MBusDeviceAddressingMode.Secondary
+            Case MBusDeviceAddressingMode.Full
                 addressingModeValueStr = "Secondary"
         End Select
 
@@ -147,7 +147,7 @@ Public Class IP2MBusDeviceResourceJsonAttributeProvider
             propertyAttributes.AddAttribute(deviceResource.Points, New JsonPropertyNameAttribute("points"))
             ' Points receives a second attribute that sets its collection representation, in
             ' addition to its "points" name.
-            propertyAttributes.AddAttribute(deviceResource.Points, New JsonCollectionRepresentationAttribute(JsonCollectionRepresentation.ArrayOfObjectsWithOneElement))
+            propertyAttributes.AddAttribute(deviceResource.Points, New JsonCollectionRepresentationAttribute(JsonCollectionRepresentation.AsKeyMap))
         End If
     End Sub
 End Class

@@ -51,10 +51,10 @@ Namespace Model.Configuration.IP2.Synchronization.MBus
                 Select Case stringValue
 
                     Case "Secondary"
-                        Me.ObjectToRead.AddressingMode.FastSetValue(Configuration.IP.MBus.MBusDeviceAddressingMode.Secondary)
+                        Me.ObjectToRead.AddressingMode.FastSetValue(Configuration.IP.MBus.MBusDeviceAddressingMode.Full)
 
                     Case "Primary"
-                        Me.ObjectToRead.AddressingMode.FastSetValue(Configuration.IP.MBus.MBusDeviceAddressingMode.Primary)
+                        Me.ObjectToRead.AddressingMode.FastSetValue(Configuration.IP.MBus.MBusDeviceAddressingMode.PrimaryAddress)
 
                     Case Else
                         Throw New JSonReadException(node, propertyName, $"{stringValue} is not a valid {GetType(Configuration.IP.MBus.MBusDeviceAddressingMode).Name} enum member")

@@ -84,16 +84,16 @@ Namespace Model.Configuration.IP2.Synchronization.MBus
                 Select Case stringValue
 
                     Case "InstantaneousValue"
-                        ObjectToRead.FunctionField.FastSetValue(MBusPointFunctionField.InstantaneousValue)
+                        ObjectToRead.FunctionField.FastSetValue(MBusPointFunctionField.InstantValue)
 
                     Case "MaximumValue"
-                        ObjectToRead.FunctionField.FastSetValue(MBusPointFunctionField.MaximumValue)
+                        ObjectToRead.FunctionField.FastSetValue(MBusPointFunctionField.Maximum)
 
                     Case "MinimumValue"
-                        ObjectToRead.FunctionField.FastSetValue(MBusPointFunctionField.MinimumValue)
+                        ObjectToRead.FunctionField.FastSetValue(MBusPointFunctionField.Minimum)
 
                     Case "ErrorValue"
-                        ObjectToRead.FunctionField.FastSetValue(MBusPointFunctionField.ErrorValue)
+                        ObjectToRead.FunctionField.FastSetValue(MBusPointFunctionField.Error)
 
                     Case Else
                         Throw New JSonReadException(node, propertyName, $"{stringValue} is not a valid {GetType(Configuration.IP.MBus.MBusPointFunctionField).Name} enum member")

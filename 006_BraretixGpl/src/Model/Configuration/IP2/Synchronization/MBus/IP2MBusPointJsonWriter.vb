@@ -68,19 +68,19 @@ Namespace Model.Configuration.IP2.Synchronization.MBus
 
             Select Case ObjectToWrite.FunctionField.Value()
 
-                Case Configuration.IP.MBus.MBusPointFunctionField.InstantaneousValue
+                Case Configuration.IP.MBus.MBusPointFunctionField.InstantValue
 
                     stringValue = "InstantaneousValue"
 
-                Case Configuration.IP.MBus.MBusPointFunctionField.MaximumValue
+                Case Configuration.IP.MBus.MBusPointFunctionField.Maximum
 
                     stringValue = "MaximumValue"
 
-                Case Configuration.IP.MBus.MBusPointFunctionField.MinimumValue
+                Case Configuration.IP.MBus.MBusPointFunctionField.Minimum
 
                     stringValue = "MinimumValue"
 
-                Case Configuration.IP.MBus.MBusPointFunctionField.ErrorValue
+                Case Configuration.IP.MBus.MBusPointFunctionField.Error
 
                     stringValue = "ErrorValue"
 
