@@ -43,7 +43,7 @@ Namespace Model.Configuration.IP.EnOcean
         ''' </summary>
         <Browsable(False)>
         <CustomValidator("OnValidateDeviceType", False)>
-        Public ReadOnly Property DeviceType As [Shared].Properties.GenericProperty(Of String)
+        Public Overridable ReadOnly Property DeviceType As [Shared].Properties.GenericProperty(Of String)
             Get
                 Return Properties("DeviceType")
             End Get

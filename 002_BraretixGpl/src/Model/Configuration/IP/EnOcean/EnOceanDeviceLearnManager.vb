@@ -45,28 +45,40 @@ Namespace Model.Configuration.IP.EnOcean
 #Region "Public properties"
         Public Event LearnedDataReceived As IEnOceanDeviceLearnManager.LearnedDataReceivedEventHandler Implements IEnOceanDeviceLearnManager.LearnedDataReceived
 
-        Public ReadOnly Property DeviceId As String Implements IEnOceanDeviceLearnManager.DeviceId
+        Public Property DeviceId As String Implements IEnOceanDeviceLearnManager.DeviceId
             Get
                 Return m_DeviceId
             End Get
+            Protected Set(value As String)
+                m_DeviceId = value
+            End Set
         End Property
 
-        Public ReadOnly Property EquipmentProfile As Integer Implements IEnOceanDeviceLearnManager.EquipmentProfile
+        Public Property EquipmentProfile As Integer Implements IEnOceanDeviceLearnManager.EquipmentProfile
             Get
                 Return m_EquipmentProfile
             End Get
+            Protected Set(value As Integer)
+                m_EquipmentProfile = value
+            End Set
         End Property
 
-        Public ReadOnly Property RSSI As Short Implements IEnOceanDeviceLearnManager.RSSI
+        Public Property RSSI As Short Implements IEnOceanDeviceLearnManager.RSSI
             Get
                 Return m_RSSI
             End Get
+            Protected Set(value As Short)
+                m_RSSI = value
+            End Set
         End Property
 
-        Public ReadOnly Property ErrorMessage As String
+        Public Property ErrorMessage As String
             Get
                 Return m_ErrorMessage
             End Get
+            Protected Set(value As String)
+                m_ErrorMessage = value
+            End Set
         End Property
 #End Region
 
@@ -156,16 +168,9 @@ Namespace Model.Configuration.IP.EnOcean
             ' device.
             Dim startLearnResponse As New EnOceanStartDeviceLearnResponse
             Try
-                Dim postRequest As New GenericXmlBodyPostRequest
-                postRequest.ApiVersions = {1UI}
-                postRequest.ResourcePath = StartLearnRestPath
-                postRequest.BodyXml = ObjectXmlHelper.WriteToXml(m_StartLearnParameters)
-
                 ' Cancellation is only noticed at these checks and during the polling delay.
                 cancellationToken.ThrowIfCancellationRequested()
-                Dim response = Device.GetService(Of IRestCommunicationService)().SendRequest(postRequest)
-
-                ObjectXmlHelper.ReadFromXml(startLearnResponse, response.Content)
+                startLearnResponse.JobId.Value = StartLearnDevice()
 
                 cancellationToken.ThrowIfCancellationRequested()
                 WaitForLearnToFinish(startLearnResponse.JobId.Value, cancellationToken)
@@ -208,6 +213,22 @@ Namespace Model.Configuration.IP.EnOcean
         End Sub
 
         ''' <summary>
+        ''' Posts the start-learn request and returns the id of the job it starts.
+        ''' </summary>
+        Protected Overridable Function StartLearnDevice() As String
+            Dim startLearnResponse As New EnOceanStartDeviceLearnResponse
+            Dim postRequest As New GenericXmlBodyPostRequest
+            postRequest.ApiVersions = {1UI}
+            postRequest.ResourcePath = StartLearnRestPath
+            postRequest.BodyXml = ObjectXmlHelper.WriteToXml(m_StartLearnParameters)
+
+            Dim response = Device.GetService(Of IRestCommunicationService)().SendRequest(postRequest)
+
+            ObjectXmlHelper.ReadFromXml(startLearnResponse, response.Content)
+            Return startLearnResponse.JobId.Value
+        End Function
+
+        ''' <summary>
         ''' Polls once per second while the job reports Running. Task.Delay throws
         ''' TaskCanceledException on cancel, and LearnWorker handles it as an
         ''' OperationCanceledException.
@@ -231,7 +252,7 @@ Namespace Model.Configuration.IP.EnOcean
         ''' <summary>
         ''' Reads the device list and keeps only the first Device element.
         ''' </summary>
-        Public Sub ReadLearnedDevice()
+        Protected Overridable Sub ReadLearnedDevice()
             Try
                 Dim doc = New NameResolutionXmlDocument With {.NameResolver = New XmlTypeNameResolver(System.Reflection.Assembly.GetExecutingAssembly())}
 

@@ -323,7 +323,7 @@ Namespace Model.Configuration.IP.EnOcean
                         For counter As Integer = 0 To Me.RepeatTime.Value - Me.Points.Value.Count - 1
                             Dim repeatNode As String = (From wsp In deviceInfo.DeviceInputProperties Where wsp.BoundProperty = Me.RepeatTime.Name).FirstOrDefault().RepeatNode
                             Dim wsi As EnOceanDeviceInputInfo = (From wpi In deviceInfo.DeviceInputs Where wpi.Name = repeatNode).FirstOrDefault()
-                            Dim newPoint As New EnOceanPoint(wsi)
+                            Dim newPoint As EnOceanPoint = CreatePoint(wsi)
                             ' The number is taken before Add, so it is one more than the current
                             ' count and the added names run in sequence.
                             newPoint.Name.FastSetValue(wsi.Name & " " & (Me.Points.Value.Count + 1))
@@ -390,6 +390,13 @@ Namespace Model.Configuration.IP.EnOcean
             End If
         End Sub
 
+        ''' <summary>
+        ''' Makes the point for one device input; the IP2 resource makes its own point type.
+        ''' </summary>
+        Protected Overridable Function CreatePoint(inputInfo As EnOceanDeviceInputInfo) As EnOceanPoint
+            Return New EnOceanPoint(inputInfo)
+        End Function
+
         Private Sub CreatePoints()
             Dim deviceInfo As EnOceanDeviceInfo = EnOceanDeviceProfileManager.GetDeviceInfo(Me.DeviceType.Value)
             If deviceInfo IsNot Nothing Then
@@ -397,7 +404,7 @@ Namespace Model.Configuration.IP.EnOcean
                 Me.Points.Value.Clear()
                 For Each p As EnOceanDeviceInputInfo In deviceInfo.DeviceInputs
                     If Not p.IsRepeated Then
-                        Dim newPoint As New EnOceanPoint(p)
+                        Dim newPoint As EnOceanPoint = CreatePoint(p)
                         newPoint.ChangeMeasurementSystem(Me.Project.MeasurementSystem, False)
                         Me.Points.Value.Add(newPoint)
                     End If

@@ -70,7 +70,7 @@ Namespace Model.Configuration.IP.EnOcean
         <XmlRepresentation(XmlRepresentation.Attribute)> _
         <[Shared].Properties.ValueRepresentation([Shared].Properties.ValueRepresentation.Direct)> _
         <[Shared].Properties.Operational(False)> _
-        Public ReadOnly Property Offset() As PropertyWithUnits(Of Single)
+        Public Overridable ReadOnly Property Offset() As PropertyWithUnits(Of Single)
             Get
                 Return CType(Properties("Offset"), PropertyWithUnits(Of Single))
             End Get
@@ -86,7 +86,7 @@ Namespace Model.Configuration.IP.EnOcean
         <XmlRepresentation(XmlRepresentation.Attribute)> _
         <[Shared].Properties.ValueRepresentation([Shared].Properties.ValueRepresentation.Direct)> _
         <[Shared].Properties.Operational(False)> _
-        Public ReadOnly Property Range() As GenericProperty(Of Integer)
+        Public Overridable ReadOnly Property Range() As GenericProperty(Of Integer)
             Get
                 Return CType(Properties("Range"), GenericProperty(Of Integer))
             End Get
@@ -100,7 +100,7 @@ Namespace Model.Configuration.IP.EnOcean
         <XmlRepresentation(XmlRepresentation.Attribute)> _
         <[Shared].Properties.ValueRepresentation([Shared].Properties.ValueRepresentation.Direct)> _
         <[Shared].Properties.Operational(False)> _
-        Public ReadOnly Property Options() As GenericProperty(Of Integer)
+        Public Overridable ReadOnly Property Options() As GenericProperty(Of Integer)
             Get
                 Return CType(Properties("Options"), GenericProperty(Of Integer))
             End Get
@@ -155,7 +155,7 @@ Namespace Model.Configuration.IP.EnOcean
         <[Shared].Properties.BindableProperty(False)> _
         <[Shared].Properties.MergeInParent(True)> _
         <Category("Resource Binding")> _
-        Public ReadOnly Property ResourceReference() As GenericProperty(Of BacnetIPResourceReference)
+        Public Overridable ReadOnly Property ResourceReference() As GenericProperty(Of BacnetIPResourceReference)
             Get
                 Return m_ResourceReferenceProp
             End Get

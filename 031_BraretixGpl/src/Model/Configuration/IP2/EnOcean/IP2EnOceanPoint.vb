@@ -421,7 +421,7 @@ Public Class IP2EnOceanDeviceLearnManager
             state.Progress.Value = 100
             ' Any failure is reported as Finished at 100%, so the polling loop ends instead of
             ' retrying forever. A failed request therefore looks like a completed job.
-            state.Status.Value = IP2JobStatus.Finished
+            state.Status.Value = IP2JobStatus.Completed
             Logger.Debug($"GetJobState ID={jobId} Exception.", ex)
         End Try
 

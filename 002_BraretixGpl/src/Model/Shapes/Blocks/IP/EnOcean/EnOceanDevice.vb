@@ -84,7 +84,7 @@ Public Class EnOceanDevice
         End Set
     End Property
 
-    Public ReadOnly Property ResourceType As Type Implements ILimitedResource.ResourceType
+    Public Overridable ReadOnly Property ResourceType As Type Implements ILimitedResource.ResourceType
         Get
             Return GetType(Configuration.IP.EnOcean.EnOceanDeviceResource)
         End Get

@@ -39,7 +39,7 @@ Public Class IP2EnOceanDeviceResourceJsonAttributeProvider
             ' Points need both attributes: the JSON name "points" and array form instead of an
             ' object.
             propertyAttributes.AddAttribute(deviceResource.Points, New JsonPropertyNameAttribute("points"))
-            propertyAttributes.AddAttribute(deviceResource.Points, New JsonCollectionRepresentationAttribute(JsonCollectionRepresentation.Array))
+            propertyAttributes.AddAttribute(deviceResource.Points, New JsonCollectionRepresentationAttribute(JsonCollectionRepresentation.AsArray))
         End If
     End Sub
 

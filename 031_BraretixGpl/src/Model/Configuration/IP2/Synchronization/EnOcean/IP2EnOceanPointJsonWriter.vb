@@ -53,7 +53,7 @@ Namespace Model.Configuration.IP2.Synchronization.EnOcean
                 Dim unitName = devicePlatform?.DefaultEnumMemberRepresentationMapper.GetMap(GetType(EngineeringUnits))?.GetAlternateRepresentation(baseunit.Id.ToString())
 
                 If Not String.IsNullOrEmpty(unitName) Then
-                    rootNode.WriteElementValueFromPath("units", unitName)
+                    JsonTools.WriteElementValueFromPath(rootNode, "units", unitName)
                 End If
             End If
         End Sub
