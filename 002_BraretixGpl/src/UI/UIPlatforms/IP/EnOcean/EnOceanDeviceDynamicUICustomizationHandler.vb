@@ -256,7 +256,7 @@ Namespace UI.UIPlatforms.IP.EnOcean
                 learnParameters.DeviceType.Value = resource.DeviceType.Value
             End If
 
-            Dim learnManager As New EnOceanDeviceLearnManager(resource.DevicePlatform.Device, application.MainForm, learnParameters)
+            Dim learnManager As EnOceanDeviceLearnManager = GetLearnManager(resource.DevicePlatform.Device, application.MainForm, learnParameters)
 
             ' Using disposes the form once the dialog has closed.
             Using form As New EnOceanLearnForm(learnManager)
@@ -301,6 +301,13 @@ Namespace UI.UIPlatforms.IP.EnOcean
             End Using
 
         End Sub
+
+        ''' <summary>
+        ''' The learn manager for the resource's device; a platform's own handler supplies its own.
+        ''' </summary>
+        Protected Overridable Function GetLearnManager(ByVal device As Braretix.Network.Data.IDevice, ByVal synchronizationObject As ISynchronizeInvoke, ByVal learnParameters As EnOceanDeviceStartLearnRequestParameters) As EnOceanDeviceLearnManager
+            Return New EnOceanDeviceLearnManager(device, synchronizationObject, learnParameters)
+        End Function
 
         ''' <summary>
         ''' These keys must match the ones read in RefreshSignalBars.

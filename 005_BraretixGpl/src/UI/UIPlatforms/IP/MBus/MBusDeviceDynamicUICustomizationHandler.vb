@@ -144,7 +144,7 @@ Namespace UI.UIPlatforms.IP.MBus
       End If
     End Sub
 
-    Private Sub OnPrimaryAddressChanged(sender As Object, e As PropertyValueChangedEventArgs)
+    Private Sub OnPrimaryAddressChanged(sender As Object, e As Braretix.Shared.Properties.PropertyValueChangedEventArgs)
       If e.RootEvent.Property.Owner IsNot Nothing AndAlso True = TypeOf e.RootEvent.Property.Owner Is MBusDeviceResource Then
         If e.RootEvent.Property Is CType(e.RootEvent.Property.Owner, MBusDeviceResource).PrimaryAddress AndAlso True = e.RootEvent.ValueChanged Then
           CheckPrimaryAddress()
@@ -152,7 +152,7 @@ Namespace UI.UIPlatforms.IP.MBus
       End If
     End Sub
 
-    Private Sub OnSecondaryAddressChanged(sender As Object, e As PropertyValueChangedEventArgs)
+    Private Sub OnSecondaryAddressChanged(sender As Object, e As Braretix.Shared.Properties.PropertyValueChangedEventArgs)
       If e.RootEvent.Property.Owner IsNot Nothing AndAlso True = TypeOf e.RootEvent.Property.Owner Is MBusDeviceResource Then
         If e.RootEvent.Property Is CType(e.RootEvent.Property.Owner, MBusDeviceResource).SecondaryAddress AndAlso True = e.RootEvent.ValueChanged Then
           CheckSecondaryAddress()
@@ -160,7 +160,7 @@ Namespace UI.UIPlatforms.IP.MBus
       End If
     End Sub
 
-    Private Sub OnManufacturerIdChanged(sender As Object, e As PropertyValueChangedEventArgs)
+    Private Sub OnManufacturerIdChanged(sender As Object, e As Braretix.Shared.Properties.PropertyValueChangedEventArgs)
       If e.RootEvent.Property.Owner IsNot Nothing AndAlso True = TypeOf e.RootEvent.Property.Owner Is MBusDeviceResource Then
         If e.RootEvent.Property Is CType(e.RootEvent.Property.Owner, MBusDeviceResource).ManufacturerId AndAlso True = e.RootEvent.ValueChanged Then
           ' The manufacturer ID takes part in the secondary address conflict check, so that check

@@ -155,7 +155,7 @@ Public Class IP2MBusPointDynamicUICustomizationHandler
         End If
     End Sub
 
-    Private Sub OnIndexChanged(sender As Object, e As PropertyValueChangedEventArgs)
+    Private Sub OnIndexChanged(sender As Object, e As Braretix.Shared.Properties.PropertyValueChangedEventArgs)
         '  Get containing resource and check if a point is registered.
         Dim point = e.RootEvent.Property.NearestOwner(Of IP2MBusPoint)()
         ' Ignores points that are no longer tracked and root events that did not change a value.
