@@ -99,6 +99,7 @@ Namespace Views.Template.Editors
 
                 ' Assigning the variable hooks its OutgoingBindingsAreInSyncChanged handler.
                 Me.m_Variable = Me.LayoutTemplate.VariableManager.GetVariable(Me.ModelObject.VariableName.Value)
+                If Me.m_Variable IsNot Nothing Then AddHandler DirectCast(Me.m_Variable, IBindingSource).IsInSyncChanged, AddressOf OnVariableOutgoingBindingAreInSyncChanged
 
                 Try
 
@@ -172,7 +173,7 @@ Namespace Views.Template.Editors
 
         End Sub
 
-        Private Sub OnVariableOutgoingBindingAreInSyncChanged(ByVal sender As Object, ByVal e As BindingSourceEventArgs) Handles m_Variable.OutgoingBindingsAreInSyncChanged
+        Private Sub OnVariableOutgoingBindingAreInSyncChanged(ByVal sender As Object, ByVal e As BindingSourceEventArgs)
 
             Me.CommonHandler.OnVariableOutgoingBindingAreInSyncChanged(sender, e)
 
@@ -257,7 +258,7 @@ Namespace Views.Template.Editors
             If ([readOnly] = True) Then
                 Me.DisplayMode = PropertyEditorDisplayMode.ReadOnly
             Else
-                Me.DisplayMode = PropertyEditorDisplayMode.ReadWrite
+                Me.DisplayMode = PropertyEditorDisplayMode.Standard
             End If
 
         End Sub
