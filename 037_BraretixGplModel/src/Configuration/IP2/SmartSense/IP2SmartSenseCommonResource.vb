@@ -80,7 +80,7 @@ Namespace Configuration.IP2.SmartSense
 
 #Region "Implementation of IResource"
 
-        Public ReadOnly Property Id As String Implements IResource.Id
+        Public ReadOnly Property Id As String Implements IGfxConfigurableObject.Id
             Get
                 Return Me.GetResourceConfigurationId()
             End Get
@@ -298,7 +298,7 @@ Namespace Configuration.IP2.SmartSense
 
                 ' Only BACnet-sourced values get bindings.
                 values =
-                    ValueManager.Values.Where(Function(v) v.DataSourceType.Value = SmartSenseValueDataSourceType.Bacnet).ToList()
+                    ValueManager.Values.Where(Function(v) v.DataSourceType.Value = SmartSenseValueDataSourceType.Resource).ToList()
 
                 For Each value As SmartSenseValue In values
                     RegisterBacnetSmartSenseValueBinding(value)
@@ -375,7 +375,7 @@ Namespace Configuration.IP2.SmartSense
 
             ' Without a factory provider, the initial sync runs from the global value (B) to the
             ' BACnet object (A).
-            Return BindingSynchronizationDirection.BToA
+            Return BindingSynchronizationDirection.FromBToA
         End Function
 
         Private Function GetResourceBindingPath(resource As IIP2BindingUriProvider) As String
@@ -403,7 +403,7 @@ Namespace Configuration.IP2.SmartSense
             If factoryInfoProvider IsNot Nothing Then
                 ' Both directions are requested relative to ElementA when a factory provider
                 ' exists.
-                Return factoryInfoProvider.GetBindingSynchronization(BindingEndpoint.ElementA, BindingSynchronizationDirection.AToB)
+                Return factoryInfoProvider.GetBindingSynchronization(BindingEndpoint.ElementA, BindingSynchronizationDirection.FromAToB)
             End If
 
             Dim trigger = New BindingSynchronizationOnChangeTrigger
@@ -422,7 +422,7 @@ Namespace Configuration.IP2.SmartSense
             Dim factoryInfoProvider As IIP2BindingFactoryInfoProvider = TryCast(resource, IIP2BindingFactoryInfoProvider)
 
             If factoryInfoProvider IsNot Nothing Then
-                Return factoryInfoProvider.GetBindingSynchronization(BindingEndpoint.ElementA, BindingSynchronizationDirection.BToA)
+                Return factoryInfoProvider.GetBindingSynchronization(BindingEndpoint.ElementA, BindingSynchronizationDirection.FromBToA)
             End If
 
             Dim trigger = New BindingSynchronizationOnChangeTrigger
@@ -446,7 +446,7 @@ Namespace Configuration.IP2.SmartSense
         ''' Provide the write requests.
         ''' </summary>
         ''' <returns>The list of configuration requests.</returns>
-        Public Function ProvideWriteRequests() As List(Of IP2ConfigurationRequest)
+        Public Function ProvideWriteRequests() As List(Of IP2ConfigurationRequest) Implements IIP2Resource.ProvideWriteRequests
             Dim requests As New List(Of IP2ConfigurationRequest)
 
             Dim writeRequest = Me.CreateDeviceConfigurationWriteRequest()
@@ -461,7 +461,7 @@ Namespace Configuration.IP2.SmartSense
         ''' Provide the read requests.
         ''' </summary>
         ''' <returns>The list of configuration requests.</returns>
-        Public Function ProvideReadRequests() As List(Of IP2ConfigurationRequest)
+        Public Function ProvideReadRequests() As List(Of IP2ConfigurationRequest) Implements IIP2Resource.ProvideReadRequests
             Dim requests As New List(Of IP2ConfigurationRequest)
 
             Dim readRequest = Me.CreateDeviceConfigurationReadRequest()
@@ -524,7 +524,7 @@ Namespace Configuration.IP2.SmartSense
         ''' Provide the delete requests.
         ''' </summary>
         ''' <returns>The list of configuration requests.</returns>
-        Public Function ProvideDeleteRequests() As List(Of IP2ConfigurationRequest)
+        Public Function ProvideDeleteRequests() As List(Of IP2ConfigurationRequest) Implements IIP2Resource.ProvideDeleteRequests
             Dim requests As New List(Of IP2ConfigurationRequest)
 
             Dim deleteRequest = Me.CreateDeviceConfigurationDeleteRequest()
