@@ -25,4 +25,11 @@ Public Class ByteLightPlatformExtensionTests
         Assert.Null(extension.GetResourceTypeFromObjectIdentifier(New ObjectIdentifier(ObjectType.AnalogValue, 20001)))
     End Sub
 
+    <Fact>
+    Public Sub ApplicationExtensionRegistersTheByteLightExtensionForTheIPPlatform()
+        DirectCast(New Braretix.Gpl.UI.UIPlatforms.IP.ByteLight.ByteLightApplicationExtension(Nothing), Braretix.Gpl.UI.IApplicationExtension).Register()
+
+        Assert.Contains(GetType(ByteLightPlatformExtension), Braretix.Gpl.Model.Platforms.Platform.GetExtensionsForPlatformType(GetType(Braretix.Gpl.Model.Platforms.IP.IPPlatform)))
+    End Sub
+
 End Class

@@ -60,7 +60,7 @@ Public Class EnOceanUIPlatformExtension
 
     Private Sub SetupEnOceanDeviceObject(ByVal displayableResource As UIPlatforms.Common.Configuration.ObjectTree.DisplayableResource)
         ' Add any delete validation/restriction/custom method here
-        displayableResource.SupportsDelete = True
+        displayableResource.SupportsRemove = True
 
         ' Add all sub-elements (PoI and VPoI)
         If (displayableResource.SupportsSubObjects) Then

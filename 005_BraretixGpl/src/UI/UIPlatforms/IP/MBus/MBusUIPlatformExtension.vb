@@ -55,7 +55,7 @@ Namespace UI.UIPlatforms.IP.MBus
 
     Protected Sub SetupMBusDeviceObject(ByVal displayableResource As DisplayableResource)
       'Delete command
-      displayableResource.SupportsDelete = True
+      displayableResource.SupportsRemove = True
 
       'Save As Device Template command
       Dim templateAction As New DisplayableObjectAction("SaveAsDeviceTemplate", "Save As Device Template...", Braretix.Gpl.UI.GplApplication.GetApplicationImage("CodeLibrary"), AddressOf OnSaveAsDeviceTemplate)

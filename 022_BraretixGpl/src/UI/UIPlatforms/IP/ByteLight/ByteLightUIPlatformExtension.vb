@@ -50,7 +50,7 @@ Public Class ByteLightUIPlatformExtension
 
     Private Sub SetupByteLightGroupObject(displayableResource As DisplayableResource)
         ' Lets ByteLight group resources be deleted from the resource tree.
-        displayableResource.SupportsDelete = True
+        displayableResource.SupportsRemove = True
     End Sub
 End Class
 End Namespace

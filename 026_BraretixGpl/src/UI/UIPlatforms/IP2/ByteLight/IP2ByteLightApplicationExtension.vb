@@ -95,7 +95,7 @@ Namespace UI.UIPlatforms.IP2.ByteLight
         End Sub
 
         Private Sub SetupByteLightGroupObject(displayableResource As DisplayableResource)
-            displayableResource.SupportsDelete = True
+            displayableResource.SupportsRemove = True
         End Sub
 #End Region
     End Class
