@@ -28,4 +28,11 @@ Public Class IPPlugInRegistrationTests
         Assert.NotNull(template.SelectSingleNode("/DeviceTemplates/DeviceTemplate"))
     End Sub
 
+    <Fact>
+    Public Sub MBusApplicationExtensionRegistersTheMBusExtensionForTheIPPlatform()
+        DirectCast(New Braretix.Gpl.UI.UIPlatforms.IP.MBus.MBusApplicationExtension(Nothing), Braretix.Gpl.UI.IApplicationExtension).Register()
+
+        Assert.Contains(GetType(MbusPlatformExtension), Braretix.Gpl.Model.Platforms.Platform.GetExtensionsForPlatformType(GetType(Braretix.Gpl.Model.Platforms.IP.IPPlatform)))
+    End Sub
+
 End Class
