@@ -59,7 +59,7 @@ Namespace UI.UIPlatforms.IP.EnOcean
 
                 ' The whole editor is rebuilt so the new width takes effect. In ReadOnlyLabel mode
                 ' the value is only stored.
-                If (Me.DisplayMode = PropertyEditorDisplayMode.DefaultControl OrElse Me.DisplayMode = PropertyEditorDisplayMode.SpecificControl) Then
+                If (Me.DisplayMode = PropertyEditorDisplayMode.Standard OrElse Me.DisplayMode = PropertyEditorDisplayMode.Readonly) Then
                     BuildControl()
                 End If
             End Set
@@ -270,10 +270,10 @@ Namespace UI.UIPlatforms.IP.EnOcean
             m_SensorTreeView = Nothing
 
             Select Case DisplayMode
-                Case PropertyEditorDisplayMode.DefaultControl, PropertyEditorDisplayMode.SpecificControl
+                Case PropertyEditorDisplayMode.Standard, PropertyEditorDisplayMode.Readonly
                     BuildUltraComboEditor()
 
-                Case PropertyEditorDisplayMode.ReadOnlyLabel
+                Case PropertyEditorDisplayMode.Label
                     BuildLabel()
             End Select
 
@@ -287,7 +287,7 @@ Namespace UI.UIPlatforms.IP.EnOcean
             m_UltraComboEditor = New Infragistics.Win.UltraWinEditors.UltraComboEditor
             m_UltraComboEditor.Site = Me.Site
             m_UltraComboEditor.Anchor = AnchorStyles.Top Or AnchorStyles.Left
-            m_UltraComboEditor.ReadOnly = (Me.DisplayMode = PropertyEditorDisplayMode.SpecificControl)
+            m_UltraComboEditor.ReadOnly = (Me.DisplayMode = PropertyEditorDisplayMode.Readonly)
             m_UltraComboEditor.TabIndex = 1
             m_UltraComboEditor.Appearance.BackColor = Color.White
             m_UltraComboEditor.DropDownStyle = Infragistics.Win.DropDownStyle.DropDown
@@ -441,10 +441,10 @@ Namespace UI.UIPlatforms.IP.EnOcean
                 End If
 
                 Select Case DisplayMode
-                    Case PropertyEditorDisplayMode.DefaultControl, PropertyEditorDisplayMode.SpecificControl
+                    Case PropertyEditorDisplayMode.Standard, PropertyEditorDisplayMode.Readonly
                         ' SpecificControl is always read-only. The other mode becomes read-only
                         ' when the bound property is.
-                        m_UltraComboEditor.ReadOnly = BoundProperty.IsReadOnly OrElse (Me.DisplayMode = PropertyEditorDisplayMode.SpecificControl)
+                        m_UltraComboEditor.ReadOnly = BoundProperty.IsReadOnly OrElse (Me.DisplayMode = PropertyEditorDisplayMode.Readonly)
 
                         ' A custom error takes precedence. The built-in "Invalid sensor" message
                         ' is set or cleared only when no custom error is present.
@@ -471,7 +471,7 @@ Namespace UI.UIPlatforms.IP.EnOcean
 
                         m_SensorTreeView.ResetScrollable()
 
-                    Case PropertyEditorDisplayMode.ReadOnlyLabel
+                    Case PropertyEditorDisplayMode.Label
                         sensor = EnOceanDeviceProfileManager.GetDeviceInfo(CInt(BoundProperty.Value))
 
                         If Not sensor Is Nothing Then
@@ -493,7 +493,7 @@ Namespace UI.UIPlatforms.IP.EnOcean
 
                 Try
                     Select Case DisplayMode
-                        Case PropertyEditorDisplayMode.DefaultControl, PropertyEditorDisplayMode.SpecificControl
+                        Case PropertyEditorDisplayMode.Standard, PropertyEditorDisplayMode.Readonly
 
                             If String.IsNullOrEmpty(CustomError) Then
                                 ClearErrorMessage(m_UltraComboEditor)
@@ -511,7 +511,7 @@ Namespace UI.UIPlatforms.IP.EnOcean
 
                             End If
 
-                        Case PropertyEditorDisplayMode.ReadOnlyLabel
+                        Case PropertyEditorDisplayMode.Label
 
                     End Select
 
@@ -546,7 +546,7 @@ Namespace UI.UIPlatforms.IP.EnOcean
         ''' Returns the focused control.
         ''' </summary>
         Public Overrides Function GetActiveControl() As Control
-            If DisplayMode = PropertyEditorDisplayMode.DefaultControl OrElse Me.DisplayMode = PropertyEditorDisplayMode.SpecificControl Then
+            If DisplayMode = PropertyEditorDisplayMode.Standard OrElse Me.DisplayMode = PropertyEditorDisplayMode.Readonly Then
                 Return m_UltraComboEditor
             Else
                 Return m_Label
