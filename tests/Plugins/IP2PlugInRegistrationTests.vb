@@ -39,4 +39,11 @@ Public Class IP2PlugInRegistrationTests
         AssertHasDeviceTemplate(extension.GetDeviceTemplateExtension())
     End Sub
 
+    <Fact>
+    Public Sub EnOceanApplicationExtensionRegistersTheEnOceanExtensionForTheIP2Platform()
+        DirectCast(New Braretix.Gpl.UI.UIPlatforms.IP2.EnOcean.IP2EnOceanApplicationExtension(Nothing), Braretix.Gpl.UI.IApplicationExtension).Register()
+
+        Assert.Contains(GetType(IP2EnOceanPlatformExtension), Braretix.Gpl.Model.Platforms.Platform.GetExtensionsForPlatformType(GetType(Braretix.Gpl.Model.Platforms.IP2.IP2Platform)))
+    End Sub
+
 End Class

@@ -29,6 +29,13 @@ Public Class IPPlugInRegistrationTests
     End Sub
 
     <Fact>
+    Public Sub EnOceanApplicationExtensionRegistersTheEnOceanExtensionForTheIPPlatform()
+        DirectCast(New Braretix.Gpl.UI.UIPlatforms.IP.EnOcean.EnOceanApplicationExtension(Nothing), Braretix.Gpl.UI.IApplicationExtension).Register()
+
+        Assert.Contains(GetType(EnOceanPlatformExtension), Braretix.Gpl.Model.Platforms.Platform.GetExtensionsForPlatformType(GetType(Braretix.Gpl.Model.Platforms.IP.IPPlatform)))
+    End Sub
+
+    <Fact>
     Public Sub MBusApplicationExtensionRegistersTheMBusExtensionForTheIPPlatform()
         DirectCast(New Braretix.Gpl.UI.UIPlatforms.IP.MBus.MBusApplicationExtension(Nothing), Braretix.Gpl.UI.IApplicationExtension).Register()
 
