@@ -76,7 +76,7 @@ Namespace Configuration.IP2.Synchronization
             ' Order matters. An output definition with duo mode None always writes "Default",
             ' whatever DuoUseTriac holds. The triac flag only picks between the two duo values.
             Select Case True
-                Case ObjectToWrite.GetOutputDefinition.DigitalOutputDuoMode = BacnetIPDigitalOutputDuoMode.NotSelectable
+                Case If(ObjectToWrite.GetOutputDefinition?.DigitalOutputDuoMode, BacnetIPDigitalOutputDuoMode.NotSelectable) = BacnetIPDigitalOutputDuoMode.NotSelectable
                     value = "Default"
                 Case ObjectToWrite.DuoUseTriac.Value
                     value = "Duo24Vac"
