@@ -16,10 +16,11 @@ Public Class EmbeddedDataTests
     End Function
 
     <Fact>
-    Public Sub TheIOModuleManagerListsItsModulesFoundByModelTypeAndNumber()
+    Public Sub TheIOModuleManagerListsItsModulesAndAnIP2IOModuleBuildsItsWriteRequest()
         Dim ioModule = BacnetIPIOModuleManager.IOModules.First()
         Assert.Same(ioModule, BacnetIPIOModuleManager.GetModuleFromModelType(ioModule.ModelType.ToLower(), ioModule.Models(0).ModelNumber))
         Assert.NotEmpty(ioModule.Outputs)
+        Assert.Single(DirectCast(CreateIP2Resource(GetType(IP2BacnetIOModuleResource)), IP2BacnetIOModuleResource).ProvideWriteRequests())
     End Sub
 
     <Fact>
