@@ -19,8 +19,8 @@ Public Class DefaultDeviceTemplateTests
         For Each platform As Platform In {New IPPlatform(New DynamicDevice(), Nothing), New IP2Platform(New DynamicDevice(), Nothing)}
             Dim project As New Project()
             project.SetDevicePlatform(platform)
-            ' IP2 keeps internal variables out; its control numeric arrays are no IPResource, whose count IPPlatform never reads from the template.
-            For Each resourceType In platform.GetAllResourceTypes().Except({GetType(InternalVariableResource), GetType(IP2ControlNumericArrayResource), GetType(IP2SortControlNumericArrayResource)}.Where(Function(t) TypeOf platform Is IP2Platform))
+            ' The platform's own resources (plug-ins bring theirs with their templates); IP2 keeps internal variables out; its control numeric arrays are no IPResource, whose count IPPlatform never reads from the template.
+            For Each resourceType In platform.GetAllResourceTypes().Where(Function(t) {GetType(Project).Assembly, GetType(IPPlatform).Assembly, GetType(IP2Platform).Assembly}.Contains(t.Assembly)).Except({GetType(InternalVariableResource), GetType(IP2ControlNumericArrayResource), GetType(IP2SortControlNumericArrayResource)}.Where(Function(t) TypeOf platform Is IP2Platform))
                 Assert.True(project.ResourceManager.CreateNextResource(resourceType) IsNot Nothing, platform.GetType().Name & " created no " & resourceType.Name)
             Next
         Next
