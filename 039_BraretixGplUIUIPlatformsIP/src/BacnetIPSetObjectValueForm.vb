@@ -137,7 +137,7 @@ Public Class BacnetIPSetObjectValueForm
         ' Add priority
         m_ComponentToEdit.AddProperty(New GenericProperty(Of CommandPriority)(m_ComponentToEdit, WritePriorityPropertyName))
         m_ComponentToEdit.Properties(WritePriorityPropertyName).AddAttribute(
-            New System.ComponentModel.BrowsableAttribute(Me.Resource.HasPriorityTable(BacnetObjectPriorityTableCheckMethod.ReadFromDevice) AndAlso Me.SetPriority = 0))
+            New System.ComponentModel.BrowsableAttribute(Me.Resource.HasPriorityTable(BacnetObjectPriorityTableCheckMethod.CheckObjectInstance) AndAlso Me.SetPriority = 0))
         m_ComponentToEdit.Properties(WritePriorityPropertyName).AddAttribute(
             New System.ComponentModel.DisplayNameAttribute("Write priority"))
         ' BACnet command priorities run from 1 (highest) to 16 (lowest).
@@ -160,12 +160,12 @@ Public Class BacnetIPSetObjectValueForm
             Case ObjectType.BinaryInput,
                  ObjectType.BinaryOutput,
                  ObjectType.BinaryValue
-                properties.AddRange({PropertyIdentifier.StateText_Value0, PropertyIdentifier.StateText_Value1})
+                properties.AddRange({PropertyIdentifier.InactiveText, PropertyIdentifier.ActiveText})
 
             Case ObjectType.MultiStateInput,
                  ObjectType.MultiStateOutput,
                  ObjectType.MultiStateValue
-                properties.Add(PropertyIdentifier.State_Text)
+                properties.Add(PropertyIdentifier.StateText)
 
             Case Else
                 properties.Add(PropertyIdentifier.Units)
@@ -174,7 +174,7 @@ Public Class BacnetIPSetObjectValueForm
         ' Out of service and present value are read for every object type.
         properties.AddRange({PropertyIdentifier.OutOfService, PropertyIdentifier.PresentValue})
 
-        If Me.Resource.HasPriorityTable(BacnetObjectPriorityTableCheckMethod.ReadFromDevice) Then
+        If Me.Resource.HasPriorityTable(BacnetObjectPriorityTableCheckMethod.CheckObjectInstance) Then
             ' Without a priority array the priority editor keeps its default value.
             properties.Add(PropertyIdentifier.PriorityArray)
         End If
@@ -184,7 +184,7 @@ Public Class BacnetIPSetObjectValueForm
 
     Private Function GetBinaryOrMultiStateEnumMembers() As List(Of PropertyEnumMember)
         Dim propertiesMembers As New List(Of PropertyEnumMember)
-        If Resource.HasPriorityTable(BacnetObjectPriorityTableCheckMethod.ReadFromDevice) Then
+        If Resource.HasPriorityTable(BacnetObjectPriorityTableCheckMethod.CheckObjectInstance) Then
             ' The NaN member is shown as "Null" and is offered only when the object has a
             ' priority array, where a null command has meaning.
             propertiesMembers.Add(New PropertyEnumMember(Double.NaN, "Null"))
@@ -252,7 +252,7 @@ Public Class BacnetIPSetObjectValueForm
         Try
             ' Only a ReadPropertyException from this call leads to the reconfigure-and-retry
             ' path below.
-            readingResult = BacnetIPObjectPropertyHelper.ReadObjectProperties(Me.Resource, ReadPropertyErrorMode.ReturnValueByPropertyIdentifier, properties.ToArray)
+            readingResult = BacnetIPObjectPropertyHelper.ReadObjectProperties(Me.Resource, ReadPropertyErrorMode.DoNotThrow, properties.ToArray)
             ValidateReadPropertiesResult(readingResult)
         Catch ex As ReadPropertyException
             Try
@@ -260,7 +260,7 @@ Public Class BacnetIPSetObjectValueForm
                 ' on the retry is logged and not retried again.
                 Resource.ConfigureDevice(m_Application.DevicePlatform)
                 System.Threading.Thread.Sleep(1000)
-                readingResult = BacnetIPObjectPropertyHelper.ReadObjectProperties(Me.Resource, ReadPropertyErrorMode.ReturnValueByPropertyIdentifier, properties.ToArray)
+                readingResult = BacnetIPObjectPropertyHelper.ReadObjectProperties(Me.Resource, ReadPropertyErrorMode.DoNotThrow, properties.ToArray)
                 ValidateReadPropertiesResult(readingResult)
             Catch ex_ As Exception
                 ErrorManager.LogError(ex_)
@@ -326,7 +326,7 @@ Public Class BacnetIPSetObjectValueForm
 
     Public Sub WriteValueToNetwork(resource As IBacnetObjectInfoProvider, isForcingValue As Boolean)
         ' Check if there is a priority array
-        Dim hasPriorityArray As Boolean = Me.Resource.HasPriorityTable(BacnetObjectPriorityTableCheckMethod.ReadFromDevice)
+        Dim hasPriorityArray As Boolean = Me.Resource.HasPriorityTable(BacnetObjectPriorityTableCheckMethod.CheckObjectInstance)
 
         ' Get old priroty
         Dim oldPriorityProperty As ObjectProperty = m_ComponentToEdit.Properties(WritePriorityPropertyName)
@@ -385,14 +385,14 @@ Public Class BacnetIPSetObjectValueForm
     Private Function GetBinaryStateTextList() As List(Of String)
         Dim result As New List(Of String)
         If Me.m_PropertyValuesFromDevice IsNot Nothing AndAlso
-                Me.m_PropertyValuesFromDevice.ContainsKey(PropertyIdentifier.StateText_Value0) AndAlso
-                Me.m_PropertyValuesFromDevice.ContainsKey(PropertyIdentifier.StateText_Value1) AndAlso
-                Me.m_PropertyValuesFromDevice(PropertyIdentifier.StateText_Value0) IsNot Nothing Then
+                Me.m_PropertyValuesFromDevice.ContainsKey(PropertyIdentifier.InactiveText) AndAlso
+                Me.m_PropertyValuesFromDevice.ContainsKey(PropertyIdentifier.ActiveText) AndAlso
+                Me.m_PropertyValuesFromDevice(PropertyIdentifier.InactiveText) IsNot Nothing Then
             ' Uses the device state texts only when both keys exist and the first text is not
             ' Nothing.
             result.AddRange({
-                            CStr(Me.m_PropertyValuesFromDevice(PropertyIdentifier.StateText_Value0)),
-                            CStr(Me.m_PropertyValuesFromDevice(PropertyIdentifier.StateText_Value1))
+                            CStr(Me.m_PropertyValuesFromDevice(PropertyIdentifier.InactiveText)),
+                            CStr(Me.m_PropertyValuesFromDevice(PropertyIdentifier.ActiveText))
                         })
         Else
             ' Otherwise falls back to the enum names Inactive and Active.
@@ -403,10 +403,10 @@ Public Class BacnetIPSetObjectValueForm
 
     Private Function GetMultiStatesStateTextList() As List(Of String)
         Dim result As New List(Of String)
-        If Me.m_PropertyValuesFromDevice IsNot Nothing AndAlso Me.m_PropertyValuesFromDevice.ContainsKey(PropertyIdentifier.State_Text) Then
+        If Me.m_PropertyValuesFromDevice IsNot Nothing AndAlso Me.m_PropertyValuesFromDevice.ContainsKey(PropertyIdentifier.StateText) Then
             ' When the state texts are unavailable the list stays empty, so only "Null" (if
             ' any) is offered.
-            result.AddRange(DirectCast(Me.m_PropertyValuesFromDevice(PropertyIdentifier.State_Text), IEnumerable))
+            result.AddRange(DirectCast(Me.m_PropertyValuesFromDevice(PropertyIdentifier.StateText), IEnumerable))
         End If
         Return result
     End Function
