@@ -6,7 +6,7 @@ Imports Braretix.Shared.Runtime
 ''' <summary>The skin plug-in (025) loaded by the GFX main window (038) as an application extension restyles the window.</summary>
 Public Class SkinExtensionTests
 
-    <Fact(Skip:="until 039's BacnetIPLookupTableConfiguration.vb is in the build: 025's SkinApplication waits on it")>
+    <Fact>
     Public Sub TheSkinExtensionLoadsAndRunsItsWholePass()
         Using main As New Forms.Main()
             main.Show()
