@@ -25,9 +25,7 @@ Public Class NLightPlatformExtensionTests
     <Fact>
     Public Sub BuildingAnIPProjectWarnsOfChannelsMixingTheFirstBridgeAndSpecificBridges()
         ' As NLightApplicationExtension registers it; the IP templates are read again to take in nLight's.
-        If Not Platform.GetExtensionsForPlatformType(GetType(IPPlatform)).Contains(GetType(NLightPlatformExtension)) Then
-            Platform.RegisterPlatformExtension(GetType(IPPlatform), GetType(NLightPlatformExtension))
-        End If
+        NLightApplicationExtensionTests.EnsureRegistered()
         IPDeviceTemplateManager.Instance.ReloadTemplates()
         Dim ipPlatform As New IPPlatform(New Braretix.Network.Data.DynamicDevice(), Nothing)
         Dim project As New Project()
