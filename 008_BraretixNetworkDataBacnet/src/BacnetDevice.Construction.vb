@@ -36,6 +36,8 @@ Partial Public Class BacnetDevice
 
 		Me.InitializeCollections()
 		Me.AddService(Me)
+		' The device is reached through the BCP server: the server's connection is the device's.
+		Me.AddService(Me.ObjectServer)
 	End Sub
 
 	''' <summary>
@@ -46,6 +48,8 @@ Partial Public Class BacnetDevice
 		Me.ReadXmlNode(xmlNode)
 		Me.InitializeCollections()
 		Me.AddService(Me)
+		' The device is reached through the BCP server: the server's connection is the device's.
+		Me.AddService(Me.ObjectServer)
 	End Sub
 
 	''' <summary>
