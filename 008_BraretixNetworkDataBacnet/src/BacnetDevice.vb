@@ -400,7 +400,7 @@ Partial Public Class BacnetDevice
 
 				If (response.State = DatabaseDeviceState.Online) Then
 					'The device is online, the state is based on the value of the 'SystemStatus' property.
-					Me.DeviceObject.Properties.Item("SystemStatus").RefreshValue()
+					Me.DeviceObject.SystemStatusProperty.RefreshValue()
 					Me.m_State = Me.DeviceObject.SystemStatus
 				Else
 					'The device is offline.

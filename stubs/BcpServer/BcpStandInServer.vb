@@ -2,7 +2,7 @@
 ' frames the client writes (24-byte header: sequence number, total length, request flag; then the payload:
 ' service class, service, members encoded by 028's BcpEncoder) for the Database services the client opens a
 ' session with: session settings, challenge and digest authentication, server and user info, network tree,
-' node info, device property read, station file list, read, write and delete; and the BACnet field bus services ReadProperty, WriteProperty,
+' node info, device state, device property read, station file list, read, write and delete; and the BACnet field bus services ReadProperty, WriteProperty,
 ' ReadPropertyMultiple, AtomicReadFile and AtomicWriteFile (stream access) on the station's devices, whose program
 ' objects carry out the program changes written to them. Other field bus services are answered ServiceNotImplemented.
 Imports System.Net
@@ -489,6 +489,13 @@ Public Class BcpStandInServer
                     .NetworkHandle = CStr(network.Attribute("h")),
                     .ParentHandle = If(CStr(node.Parent.Attribute("h")), String.Empty),
                     .LocalDeviceHandle = LocalDeviceHandle(network)}
+
+            Case DatabaseServiceType.GetDeviceState
+                ' Every device of the station answers: the database sees it online.
+                Dim request As GetDeviceStateRequest = Decode(Of GetDeviceStateRequest)(members)
+                Dim device As XElement = m_Station.FindNode(request.DeviceHandle)
+                If device Is Nothing OrElse device.Name <> "Dev" Then Return Failure(DatabaseResponseCode.InvalidDeviceHandle)
+                Return New GetDeviceStateSuccessResponse With {.State = DatabaseDeviceState.Online}
 
             Case DatabaseServiceType.ReadProperty
                 ' A device's property as the station's database holds it (the client reads its local device this way).

@@ -1,7 +1,6 @@
 Imports System.Net
 Imports System.Net.Sockets
 Imports System.Reflection
-Imports System.Windows.Forms
 Imports Braretix.Gpl.Model.Platforms
 Imports Braretix.Gpl.Model.Platforms.Bacnet
 Imports Braretix.Gpl.UI.Startup
@@ -10,8 +9,8 @@ Imports Braretix.Network.Data
 Imports Braretix.Plugin
 
 ''' <summary>
-''' GFX (038) connects to the BCP stand-in (stubs/BcpServer) through its "BACnet AX" server type (019), lists the
-''' stand-in's devices in its network explorer and takes a device's BACnet platform (032).
+''' GFX (038) connects to the BCP stand-in (stubs/BcpServer) as its "BACnet AX" server type (019) does, lists the stand-in's
+''' devices in its network explorer, and a BCP controller gets its BACnet platform (032), which sees it online.
 ''' </summary>
 Public Class BacnetAXConnectionTests
 
@@ -24,24 +23,29 @@ Public Class BacnetAXConnectionTests
         Dim exe As String = Path.GetFullPath(Path.Combine(ProgramRun.Beside(""), "..", "..", "..", "stubs", "BcpServer", "bin", "Debug", "BcpServer.exe"))
         Dim standIn = Process.Start(New ProcessStartInfo("mono", """" & exe & """ --port " & port) With {.UseShellExecute = False, .RedirectStandardOutput = True})
         standIn.StandardOutput.ReadLine()
+        Dim runtime = GplApplicationRuntimeManager.Instance
+        Dim server As IObjectServer = Nothing
         Try
-            Dim runtime = GplApplicationRuntimeManager.Instance
             GetType(GplApplicationRuntimeManager).GetMethod("OnStartingApplication", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(runtime, Nothing)
             ' As the server connection dialog does: the handler filled in by the user, then Connect.
-            Using handler As New BacnetAXConnectionHandler()
+            Using handler As New BacnetAXConnectionHandler(), explorer As New NetworkExplorer()
                 CType(handler, IDirectConnectionHandler).Initialize()
                 For Each entry In {({"txtAddress", "127.0.0.1"}), ({"txtPort", port.ToString()}), ({"txtUsername", "admin"}), ({"txtPassword", "admin"})}
                     handler.Controls.Find(entry(0), True).Single().Text = entry(1)
                 Next
-                Using server = DirectCast(handler.Connect(runtime), Bacnet.BacnetObjectServer), explorer As New NetworkExplorer() With {.RootObject = server}
-                    explorer.LoadTreeView()
-                    Dim devices = explorer.GetAllEntitiesOfType(Of IDevice)(server)
+                server = handler.Connect(runtime)
+                explorer.RootObject = server
+                explorer.LoadTreeView()
+                Dim devices = explorer.GetAllEntitiesOfType(Of IDevice)(server)
 
-                    Assert.Equal({"AHU1", "Controller1", "Gateway"}, devices.Select(Function(d) d.Name).OrderBy(Function(n) n))
-                    Assert.IsType(Of BacnetPlatform)(PlatformManager.GetDevicePlatform(devices.Single(Function(d) d.Name = "Controller1"), Nothing))
-                End Using
+                Assert.Equal({"AHU1", "Controller1", "Gateway"}, devices.Select(Function(d) d.Name).OrderBy(Function(n) n))
+                Dim platform = Assert.IsType(Of BacnetPlatform)(PlatformManager.GetDevicePlatform(devices.Single(Function(d) d.Name = "Controller1"), Nothing))
+                Assert.True(platform.IsDeviceCurrentlyOnline())
             End Using
         Finally
+            ' GFX's own server is left as it was before the test (no plug-in starter, no connection).
+            GetType(ApplicationRuntimeManager).GetField("m_PluginStarter", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(runtime, Nothing)
+            server?.CloseConnection()
             standIn.Kill()
         End Try
     End Sub
