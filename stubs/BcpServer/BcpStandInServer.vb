@@ -2,7 +2,7 @@
 ' frames the client writes (24-byte header: sequence number, total length, request flag; then the payload:
 ' service class, service, members encoded by 028's BcpEncoder) for the Database services the client opens a
 ' session with: session settings, challenge and digest authentication, server and user info, network tree,
-' node info, device state, device property read, station file list, read, write and delete; and the BACnet field bus services ReadProperty, WriteProperty,
+' node info, device state, database object value (a node's Slot elements), device property read, station file list, read, write and delete; and the BACnet field bus services ReadProperty, WriteProperty,
 ' ReadPropertyMultiple, AtomicReadFile and AtomicWriteFile (stream access) on the station's devices, whose program
 ' objects carry out the program changes written to them. Other field bus services are answered ServiceNotImplemented.
 Imports System.Net
@@ -496,6 +496,14 @@ Public Class BcpStandInServer
                 Dim device As XElement = m_Station.FindNode(request.DeviceHandle)
                 If device Is Nothing OrElse device.Name <> "Dev" Then Return Failure(DatabaseResponseCode.InvalidDeviceHandle)
                 Return New GetDeviceStateSuccessResponse With {.State = DatabaseDeviceState.Online}
+
+            Case DatabaseServiceType.GetObjectValue
+                ' A value of the database below a node (a device's "BcpParameters/<name>"): its Slot element, empty when it has none.
+                Dim request As GetObjectValueRequest = Decode(Of GetObjectValueRequest)(members)
+                Dim node As XElement = m_Station.FindNode(request.ObjectHandle)
+                If node Is Nothing Then Return Failure(DatabaseResponseCode.InvalidDeviceHandle)
+                Dim slot As XElement = node.Elements("Slot").FirstOrDefault(Function(x) CStr(x.Attribute("path")) = request.ObjectPath)
+                Return New GetObjectValueSuccessResponse With {.Value = If(CStr(slot?.Attribute("value")), String.Empty)}
 
             Case DatabaseServiceType.ReadProperty
                 ' A device's property as the station's database holds it (the client reads its local device this way).
