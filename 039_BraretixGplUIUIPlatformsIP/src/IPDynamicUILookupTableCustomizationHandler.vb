@@ -40,7 +40,7 @@ Public Class IPDynamicUILookupTableCustomizationHandler
         If Not ReferenceEquals(prop, resource.SignalInterpretation) Then Return False
 
         Select Case resource.SignalInterpretation.Value
-            Case BacnetIPInputSignalInterpretation.Voltage_LookupTable, BacnetIPInputSignalInterpretation.Resistance_LookupTable
+            Case BacnetIPInputSignalInterpretation.TransTable, BacnetIPInputSignalInterpretation.MultiLevel
                 Return True
         End Select
 
@@ -82,15 +82,15 @@ Public Class IPDynamicUILookupTableCustomizationHandler
                     configuration.InputMinValue = 0
                     configuration.InputMaxValue = 350000
                     configuration.InputUnits = UnitsManager.GetUnit(EngineeringUnits.Ohms)
-                Case BacnetIPInputSignalType.Voltage_0To5
+                Case BacnetIPInputSignalType.Voltage0To5Volts
                     configuration.InputMinValue = 0
                     configuration.InputMaxValue = 5
                     configuration.InputUnits = UnitsManager.GetUnit(EngineeringUnits.Volts)
-                Case BacnetIPInputSignalType.Voltage_0To10
+                Case BacnetIPInputSignalType.Voltage0To10Volts
                     configuration.InputMinValue = 0
                     configuration.InputMaxValue = 10
                     configuration.InputUnits = UnitsManager.GetUnit(EngineeringUnits.Volts)
-                Case BacnetIPInputSignalType.Current_0To20
+                Case BacnetIPInputSignalType.Current0To20Milliamps
                     configuration.InputMinValue = 0
                     configuration.InputMaxValue = 20
                     configuration.InputUnits = UnitsManager.GetUnit(EngineeringUnits.Milliamperes)
@@ -98,7 +98,7 @@ Public Class IPDynamicUILookupTableCustomizationHandler
 
             ' A resistance lookup table maps to state texts; a voltage lookup table maps to
             ' numeric values.
-            If resource.SignalInterpretation.Value = BacnetIPInputSignalInterpretation.Resistance_LookupTable Then
+            If resource.SignalInterpretation.Value = BacnetIPInputSignalInterpretation.MultiLevel Then
                 configuration.LookupTableMode = BacnetIPLookupTableMode.StateTextMode
             Else
                 configuration.LookupTableMode = BacnetIPLookupTableMode.NumericMode
