@@ -25,6 +25,12 @@ Public Class BacnetAXConnectionTests
         standIn.StandardOutput.ReadLine()
         Dim runtime = GplApplicationRuntimeManager.Instance
         Dim server As IObjectServer = Nothing
+        Dim starterTypes = CType(GetType(PluginStartupManager).GetField("m_StarterTypes", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing), List(Of Type))
+        Dim startersBefore = starterTypes.ToList()
+        starterTypes.Clear() ' GFX's own plug-in starters only, as GFX's start registers them
+        Dim connected = GetType(ApplicationRuntimeManager).GetField("ObjectServerConnectedEvent", BindingFlags.NonPublic Or BindingFlags.Instance)
+        Dim windows = connected.GetValue(runtime)
+        connected.SetValue(runtime, Nothing) ' no GFX main window listens in this test
         Try
             GetType(GplApplicationRuntimeManager).GetMethod("OnStartingApplication", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(runtime, Nothing)
             ' As the server connection dialog does: the handler filled in by the user, then Connect.
@@ -43,7 +49,10 @@ Public Class BacnetAXConnectionTests
                 Assert.True(platform.IsDeviceCurrentlyOnline())
             End Using
         Finally
-            ' GFX's own server is left as it was before the test (no plug-in starter, no connection).
+            ' Left as before the test: the registered plug-in starters, no plug-in starter connected, no connection.
+            starterTypes.Clear()
+            starterTypes.AddRange(startersBefore)
+            connected.SetValue(runtime, windows)
             GetType(ApplicationRuntimeManager).GetField("m_PluginStarter", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(runtime, Nothing)
             server?.CloseConnection()
             standIn.Kill()
