@@ -8,7 +8,7 @@ Namespace Global.Braretix.Gpl.UI.UIPlatforms.IP.SmartSense
   ''' Rebuilds the dynamic UI whenever the LimitMode of a limits component really changes.
   ''' </summary>
   Public Class IPDynamicUISmartSenseLimitsPropertiesCustomizationHandler
-    Inherits ObjectTree.DynamicUICustomizationHandler
+    Inherits Network.Win.ObjectTree.DynamicUICustomizationHandler
 
     ''' <summary>
     ''' Components whose LimitMode handler is attached. This keeps one subscription per component
@@ -22,7 +22,7 @@ Namespace Global.Braretix.Gpl.UI.UIPlatforms.IP.SmartSense
       End Get
     End Property
 
-    Public Sub New(ByVal dynamicUIControl As ObjectTree.PropertyContainerDynamicUI)
+    Public Sub New(ByVal dynamicUIControl As Network.Win.ObjectTree.PropertyContainerDynamicUI)
       MyBase.New(dynamicUIControl)
       m_RegisteredLimitsComponents = New HashSet(Of ISmartSenseLimits)
     End Sub
@@ -35,7 +35,7 @@ Namespace Global.Braretix.Gpl.UI.UIPlatforms.IP.SmartSense
       MyBase.Dispose()
     End Sub
 
-    Public Overrides Function CanCustomizePropertyEditor(ByVal prop As [Shared].Properties.ObjectProperty, ByVal editor As Win.PropertyEditor) As Boolean
+    Public Overrides Function CanCustomizePropertyEditor(ByVal prop As [Shared].Properties.ObjectProperty, ByVal editor As Network.Win.PropertyEditor) As Boolean
       If Not TypeOf prop.Owner Is ISmartSenseLimits Then Return False
 
       Dim limitsComponent = DirectCast(prop.Owner, ISmartSenseLimits)
@@ -43,7 +43,7 @@ Namespace Global.Braretix.Gpl.UI.UIPlatforms.IP.SmartSense
       Return prop Is limitsComponent.LimitMode
     End Function
 
-    Public Overrides Sub CustomizePropertyEditor(ByVal prop As [Shared].Properties.ObjectProperty, ByVal editor As Win.PropertyEditor)
+    Public Overrides Sub CustomizePropertyEditor(ByVal prop As [Shared].Properties.ObjectProperty, ByVal editor As Network.Win.PropertyEditor)
       Dim limitsComponent = TryCast(prop.Owner, ISmartSenseLimits)
       If limitsComponent IsNot Nothing Then
         RegisterLimitsComponentHandlers(limitsComponent)

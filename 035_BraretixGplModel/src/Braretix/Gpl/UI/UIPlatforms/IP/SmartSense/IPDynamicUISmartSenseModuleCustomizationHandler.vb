@@ -12,7 +12,7 @@ Imports Braretix.Gpl.Resources
 Namespace Global.Braretix.Gpl.UI.UIPlatforms.IP.SmartSense
 
   Partial Public Class IPDynamicUISmartSenseModuleCustomizationHandler
-    Inherits DynamicUICustomizationHandler
+    Inherits Network.Win.ObjectTree.DynamicUICustomizationHandler
 
 #Region "Interface - DynamicUICustomizationHandler"
 
@@ -24,7 +24,7 @@ Namespace Global.Braretix.Gpl.UI.UIPlatforms.IP.SmartSense
 
 #End Region
 
-    Public Sub New(ByVal dynamicUIControl As ObjectTree.PropertyContainerDynamicUI)
+    Public Sub New(ByVal dynamicUIControl As Network.Win.ObjectTree.PropertyContainerDynamicUI)
       MyBase.New(dynamicUIControl)
       m_RegisteredResources = New HashSet(Of SmartSenseModuleResource)
       ' Removed again in Dispose. Otherwise the control would keep this handler attached after
@@ -65,7 +65,7 @@ Namespace Global.Braretix.Gpl.UI.UIPlatforms.IP.SmartSense
       Next
     End Sub
 
-    Public Overrides Function CanCustomizePropertyEditor(ByVal prop As [Shared].Properties.ObjectProperty, ByVal editor As Win.PropertyEditor) As Boolean
+    Public Overrides Function CanCustomizePropertyEditor(ByVal prop As [Shared].Properties.ObjectProperty, ByVal editor As Network.Win.PropertyEditor) As Boolean
 
       If Not TypeOf prop.Owner Is SmartSenseModuleResource Then Return False
 
@@ -79,7 +79,7 @@ Namespace Global.Braretix.Gpl.UI.UIPlatforms.IP.SmartSense
 
     End Function
 
-    Public Overrides Sub CustomizePropertyEditor(ByVal prop As [Shared].Properties.ObjectProperty, ByVal editor As Win.PropertyEditor)
+    Public Overrides Sub CustomizePropertyEditor(ByVal prop As [Shared].Properties.ObjectProperty, ByVal editor As Network.Win.PropertyEditor)
 
       If NotifyPropertyEditorCustomizing(prop, editor) Then
         Dim resource = TryCast(prop.Owner, SmartSenseModuleResource)

@@ -9,7 +9,7 @@ Namespace Global.Braretix.Gpl.UI.UIPlatforms.IP.SmartSense
   ''' Rebuilds the dynamic UI whenever the DataSourceType of a SmartSenseValue really changes.
   ''' </summary>
   Public Class IPDynamicUISmartSenseValueCustomizationHandler
-    Inherits DynamicUICustomizationHandler
+    Inherits Network.Win.ObjectTree.DynamicUICustomizationHandler
 
     ''' <summary>
     ''' Values whose DataSourceType handler is attached, one subscription each. Dispose detaches
@@ -27,7 +27,7 @@ Namespace Global.Braretix.Gpl.UI.UIPlatforms.IP.SmartSense
 
 #End Region
 
-    Public Sub New(ByVal dynamicUIControl As ObjectTree.PropertyContainerDynamicUI)
+    Public Sub New(ByVal dynamicUIControl As Network.Win.ObjectTree.PropertyContainerDynamicUI)
       MyBase.New(dynamicUIControl)
       m_RegisteredSmartSenseValues = New HashSet(Of SmartSenseValue)
     End Sub
@@ -40,7 +40,7 @@ Namespace Global.Braretix.Gpl.UI.UIPlatforms.IP.SmartSense
       MyBase.Dispose()
     End Sub
 
-    Public Overrides Function CanCustomizePropertyEditor(ByVal prop As [Shared].Properties.ObjectProperty, ByVal editor As Win.PropertyEditor) As Boolean
+    Public Overrides Function CanCustomizePropertyEditor(ByVal prop As [Shared].Properties.ObjectProperty, ByVal editor As Network.Win.PropertyEditor) As Boolean
 
       If Not TypeOf prop.Owner Is SmartSenseValue Then Return False
 
@@ -49,7 +49,7 @@ Namespace Global.Braretix.Gpl.UI.UIPlatforms.IP.SmartSense
 
     End Function
 
-    Public Overrides Sub CustomizePropertyEditor(ByVal prop As [Shared].Properties.ObjectProperty, ByVal editor As Win.PropertyEditor)
+    Public Overrides Sub CustomizePropertyEditor(ByVal prop As [Shared].Properties.ObjectProperty, ByVal editor As Network.Win.PropertyEditor)
 
       Dim item As SmartSenseValue = TryCast(prop.Owner, SmartSenseValue)
       If item IsNot Nothing Then

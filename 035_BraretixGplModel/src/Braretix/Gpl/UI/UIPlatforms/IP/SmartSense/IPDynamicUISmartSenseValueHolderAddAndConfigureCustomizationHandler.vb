@@ -20,17 +20,17 @@ Namespace Global.Braretix.Gpl.UI.UIPlatforms.IP.SmartSense
 
     End Class
 
-    Public Sub New(ByVal dynamicUIControl As ObjectTree.PropertyContainerDynamicUI)
+    Public Sub New(ByVal dynamicUIControl As Network.Win.ObjectTree.PropertyContainerDynamicUI)
       MyBase.New(dynamicUIControl)
     End Sub
 
-    Public Overrides Function CanCustomizePropertyEditor(ByVal prop As [Shared].Properties.ObjectProperty, ByVal editor As PropertyEditor) As Boolean
+    Public Overrides Function CanCustomizePropertyEditor(ByVal prop As [Shared].Properties.ObjectProperty, ByVal editor As Network.Win.PropertyEditor) As Boolean
       ' Only the ReferenceIndexProperty is customized. Other properties of the same holder keep a
       ' plain editor.
       Return TypeOf prop.Owner Is SmartSenseValueHolder AndAlso prop Is DirectCast(prop.Owner, SmartSenseValueHolder).ReferenceIndexProperty
     End Function
 
-    Public Overrides Sub CustomizePropertyEditor(ByVal prop As [Shared].Properties.ObjectProperty, ByVal editor As PropertyEditor)
+    Public Overrides Sub CustomizePropertyEditor(ByVal prop As [Shared].Properties.ObjectProperty, ByVal editor As Network.Win.PropertyEditor)
       If NotifyPropertyEditorCustomizing(prop, editor) Then
         Dim valueHolder As SmartSenseValueHolder = TryCast(prop.Owner, SmartSenseValueHolder)
         ' Without a ValueManager there is nowhere to create or look up values, so no buttons are
@@ -57,21 +57,21 @@ Namespace Global.Braretix.Gpl.UI.UIPlatforms.IP.SmartSense
       End If
     End Sub
 
-    Protected Overrides Sub OnEditorCustomizationAdded(ByVal editor As PropertyEditor, ByVal customizationInfo As ObjectTree.DynamicUIEditorCustomizationInfo)
+    Protected Overrides Sub OnEditorCustomizationAdded(ByVal editor As Network.Win.PropertyEditor, ByVal customizationInfo As Network.Win.ObjectTree.DynamicUIEditorCustomizationInfo)
       MyBase.OnEditorCustomizationAdded(editor, customizationInfo)
       RegisterEditorCustomizationHandlers(editor, DirectCast(customizationInfo, EditorCustomizationInfo))
     End Sub
 
-    Protected Overrides Sub OnEditorCustomizationRemoved(ByVal editor As PropertyEditor, ByVal customizationInfo As ObjectTree.DynamicUIEditorCustomizationInfo)
+    Protected Overrides Sub OnEditorCustomizationRemoved(ByVal editor As Network.Win.PropertyEditor, ByVal customizationInfo As Network.Win.ObjectTree.DynamicUIEditorCustomizationInfo)
       MyBase.OnEditorCustomizationRemoved(editor, customizationInfo)
       UnregisterEditorCustomizationHandlers(editor, DirectCast(customizationInfo, EditorCustomizationInfo))
     End Sub
 
-    Private Sub RegisterEditorCustomizationHandlers(ByVal editor As PropertyEditor, ByVal customizationInfo As EditorCustomizationInfo)
+    Private Sub RegisterEditorCustomizationHandlers(ByVal editor As Network.Win.PropertyEditor, ByVal customizationInfo As EditorCustomizationInfo)
       AddHandler customizationInfo.ValueHolder.ReferenceIndexProperty.ValueChanged, AddressOf OnValueIndexChanged
     End Sub
 
-    Private Sub UnregisterEditorCustomizationHandlers(ByVal editor As PropertyEditor, ByVal customizationInfo As EditorCustomizationInfo)
+    Private Sub UnregisterEditorCustomizationHandlers(ByVal editor As Network.Win.PropertyEditor, ByVal customizationInfo As EditorCustomizationInfo)
       RemoveHandler customizationInfo.ValueHolder.ReferenceIndexProperty.ValueChanged, AddressOf OnValueIndexChanged
     End Sub
 
