@@ -191,7 +191,7 @@ Public Class SmartSenseReferenceSelectionForm
         ' Runs before PropertyContainer is assigned, so handlers registered here are in place for
         ' the build.
         If UICustomizationHandlersRegistrationCallback IsNot Nothing Then
-            UICustomizationHandlersRegistrationCallback(m_dynamicUIControl)
+            UICustomizationHandlersRegistrationCallback.Invoke(m_dynamicUIControl)
         End If
 
         Dim referenceComponent As New [Shared].Properties.Component

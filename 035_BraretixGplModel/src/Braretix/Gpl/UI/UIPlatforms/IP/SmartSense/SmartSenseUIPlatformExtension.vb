@@ -261,7 +261,7 @@ Namespace Global.Braretix.Gpl.UI.UIPlatforms.IP.SmartSense
       Private Sub SetupSmartSenseModuleResourceObject(displayableResource As DisplayableResource)
          Dim ssmr As SmartSenseModuleResource = CType(displayableResource.Resource, SmartSenseModuleResource)
 
-         displayableResource.SupportsDelete = Not ssmr.IsInternal
+         displayableResource.SupportsRemove = Not ssmr.IsInternal
       End Sub
 
       ''' <summary>

@@ -69,7 +69,7 @@ Public Class SmartSenseValueConfigurationForm
     Protected Overrides Function CreateDynamicUIControl() As PropertyContainerDynamicUI
         ' The handler is attached to every dynamic UI this form creates.
         Dim dynamicUI As PropertyContainerDynamicUI = MyBase.CreateDynamicUIControl()
-        AddHandler dynamicUI.Builder.EditorCreator.EditorCreated, Sub(s, e As EditorCreatedEventArgs)
+        AddHandler dynamicUI.Builder.EditorCreator.EditorCreated, Sub(s As Object, e As EditorCreatedEventArgs)
                                                                       ' FreezeCategory and Value are read when each editor
                                                                       ' is created, so a change made after the editors
                                                                       ' exist does not reach them. The match is by

@@ -73,7 +73,7 @@ Namespace Global.Braretix.Gpl.UIPlatforms.ResourceViewers.IP.SmartSense
 
       Dim ErrorMessagePropertyGroup = New PropertyGroup("Output messages")
       Dim ErrorMessageObjectProperties = New List(Of ObjectProperty)
-      Dim layoutControl = (New LabelUIStyler With {.AllowToggleVisibility = False, .PropertyContainerPadding = New Padding(0, 5, 0, 0)}).StyleGroup(Nothing, panel, ErrorMessagePropertyGroup, ErrorMessageObjectProperties)
+      Dim layoutControl = (New LabelUIStyler With {.AllowToggleVisibility = False, .PropertyContainerPadding = New Padding(0, 5, 0, 0)}).StyleGroup(Nothing, panel, ErrorMessagePropertyGroup)
 
       layoutControl.Dock = DockStyle.Fill
 
