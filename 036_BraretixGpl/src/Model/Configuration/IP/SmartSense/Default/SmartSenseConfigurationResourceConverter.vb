@@ -104,7 +104,7 @@ Namespace Model.Configuration.IP.SmartSense.Default
 
 			If createInProject Then
 				res = DirectCast(m_Project.ResourceManager.CreateNextResource(GetType(SmartSenseAdvancedConfigurationResource), Nothing, String.Empty, _
-																												 True, 0, DeviceGroupEnumeration.UndefinedValue), SmartSenseAdvancedConfigurationResource)
+																												 True, 0, 0), SmartSenseAdvancedConfigurationResource)
 			Else
 				res = New SmartSenseAdvancedConfigurationResource(-1)
 			End If

@@ -200,7 +200,7 @@ Namespace UI.UIPlatforms.IP.SmartSense.Default
 
     Private Sub SetupSmartSenseSimpleConfigurationObject(ByVal displayableResource As DisplayableResource)
 
-      displayableResource.SupportsDelete = True
+      displayableResource.SupportsRemove = True
 
       ' Setup SmartSense configuration actions
       Dim actionsCount As Integer =
@@ -224,7 +224,7 @@ Namespace UI.UIPlatforms.IP.SmartSense.Default
     ''' </summary>
     Private Sub SetupSmartSenseAdvancedConfigurationObject(ByVal displayableResource As DisplayableResource)
 
-      displayableResource.SupportsDelete = True
+      displayableResource.SupportsRemove = True
 
       ' Create 'Main Rolling' group and its add actions
 

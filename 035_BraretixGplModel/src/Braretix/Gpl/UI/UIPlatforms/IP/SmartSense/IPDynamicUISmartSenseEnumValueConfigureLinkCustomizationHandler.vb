@@ -51,7 +51,7 @@ Public Class IPDynamicUISmartSenseEnumValueConfigureLinkCustomizationHandler
     End If
 
     ' ExtraControls mode is what lets the link appear next to the editor.
-    editor.DisplayMode = PropertyEditorDisplayMode.ExtraControls
+    editor.DisplayMode = PropertyEditorDisplayMode.Standard
     Dim configureLink As New LinkLabel()
     configureLink.AutoSize = True
     configureLink.Cursor = Cursors.Hand

@@ -75,7 +75,7 @@ Public Class SmartSenseValueConfigurationForm
                                                                       ' exist does not reach them. The match is by
                                                                       ' reference to Value.Category.
                                                                       If FreezeCategory AndAlso e.Property Is Me.Value.Category Then
-                                                                          e.Editor.DisplayMode = PropertyEditorDisplayMode.Disabled
+                                                                          e.Editor.DisplayMode = PropertyEditorDisplayMode.Readonly
                                                                       End If
                                                                   End Sub
         Return dynamicUI
