@@ -57,6 +57,12 @@ Namespace Configuration.IP.SmartSense
         <Description("Advanced schedule")>
         Advanced = 10
 
+        ''' <summary>
+        ''' The IP2 simple schedule (value guessed: no file settles it).
+        ''' </summary>
+        <Description("Simple schedule")>
+        Simple = 11
+
     End Enum
 
 

@@ -21,6 +21,23 @@ Namespace Configuration.IP.SmartSense
         <Description("Program")>
         Program = &H2
 
+        ''' <summary>
+        ''' IP2 data sources (values guessed: no file settles them). A global value is bound to a device
+        ''' resource, a RAM value is not; Standard values are written as global values, EngineerLocal
+        ''' ones as local values.
+        ''' </summary>
+        <Description("Global value")>
+        GlobalValue = &H3
+
+        <Description("RAM value")>
+        RamValue = &H4
+
+        <Description("Standard")>
+        Standard = &H5
+
+        <Description("Engineer local")>
+        EngineerLocal = &H6
+
     End Enum
 
 End Namespace

@@ -15,7 +15,7 @@ Namespace Configuration.IP2.Synchronization.SmartSense
         ''' </summary>
         Public Sub New()
             ' The custom actions are written under "custom-actions" as a JSON array.
-            MyBase.New("custom-actions", JsonCollectionRepresentation.Array)
+            MyBase.New("custom-actions", JsonCollectionRepresentation.AsArray)
         End Sub
 #End Region
 

@@ -441,7 +441,7 @@ Namespace Configuration.IP2.Synchronization.SmartSense
         Case prop Is Me.ObjectToRead.SensorHumidityOffset
           Return Me.ObjectToRead.SupportsInputType(SmartSenseInputType.Humidity)
         Case prop Is Me.ObjectToRead.LuxOffset
-          Return Me.ObjectToRead.SupportsInputType(SmartSenseInputType.Lux)
+          Return Me.ObjectToRead.SupportsInputType(SmartSenseInputType.LuxLevel)
         Case Else
           Return True
       End Select

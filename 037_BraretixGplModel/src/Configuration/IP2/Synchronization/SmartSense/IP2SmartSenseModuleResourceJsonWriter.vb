@@ -51,7 +51,7 @@ Namespace Configuration.IP2.Synchronization.SmartSense
                 Case prop Is ObjectToWrite.SensorTemperatureOffset
                     Return ObjectToWrite.SupportsInputType(SmartSenseInputType.SpaceTemp)
                 Case prop Is ObjectToWrite.LuxOffset
-                    Return ObjectToWrite.SupportsInputType(SmartSenseInputType.Light)
+                    Return ObjectToWrite.SupportsInputType(SmartSenseInputType.LuxLevel)
                 Case Else
                     Return True
             End Select

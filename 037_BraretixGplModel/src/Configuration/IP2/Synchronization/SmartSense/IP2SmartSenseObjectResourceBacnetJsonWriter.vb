@@ -43,9 +43,9 @@ Namespace Configuration.IP2.Synchronization.SmartSense
             ' omit both.
             Select Case True
                 Case prop Is ObjectToWrite.ObjectUnit
-                    Return ObjectToWrite.ObjectType = ObjectType.ANALOG_INPUT_OBJECT
+                    Return ObjectToWrite.ObjectType = ObjectType.AnalogInput
                 Case prop Is ObjectToWrite.CovIncrement
-                    Return ObjectToWrite.ObjectType = ObjectType.ANALOG_INPUT_OBJECT
+                    Return ObjectToWrite.ObjectType = ObjectType.AnalogInput
                 Case Else
                     Return True
             End Select
@@ -67,7 +67,7 @@ Namespace Configuration.IP2.Synchronization.SmartSense
         Private Sub WriteTrueAndFalseTexts(ByVal rootNode As Newtonsoft.Json.Linq.JContainer)
             ' Only binary input objects get inactive and active texts. Other object types get
             ' neither.
-            If ObjectToWrite.ObjectType = ObjectType.BINARY_INPUT_OBJECT Then
+            If ObjectToWrite.ObjectType = ObjectType.BinaryInput Then
                 ' The returned list must hold at least two entries. Index 0 becomes
                 ' "inactive-text" and index 1 becomes "active-text".
                 Dim binaryStates = EnumStatesHelper.GetBinaryStatesFromFormat(ObjectToWrite.ResourceFormat, ObjectToWrite.Project)

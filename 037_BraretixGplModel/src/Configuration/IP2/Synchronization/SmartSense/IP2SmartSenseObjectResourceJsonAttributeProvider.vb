@@ -94,7 +94,7 @@ Namespace Configuration.IP2.Synchronization.SmartSense
                 propertyAttributes.AddAttribute(typedObject.CovMinSendTime, New JsonPropertyNameAttribute("cov-min-send-time"))
                 propertyAttributes.AddAttribute(typedObject.CovIncrement, New JsonPropertyNameAttribute("cov-increment"))
                 propertyAttributes.AddAttribute(typedObject.ObjectUnit, New JsonPropertyNameAttribute("units"))
-                propertyAttributes.AddAttribute(typedObject.Alarm, New JsonPropertyNameAttribute("alarm"))
+                propertyAttributes.AddAttribute(typedObject.AlarmProperty, New JsonPropertyNameAttribute("alarm"))
 
                 ' The context strings must equal the values passed in the writers' class
                 ' attributes. The BACnet writer passes the literal "Bacnet", so changing
@@ -125,7 +125,7 @@ Namespace Configuration.IP2.Synchronization.SmartSense
             propertyAttributes.AddAttribute(resource.CovMinSendTime, New JsonVisibleAttribute(False))
             propertyAttributes.AddAttribute(resource.CovPeriod, New JsonVisibleAttribute(False))
             propertyAttributes.AddAttribute(resource.CovIncrement, New JsonVisibleAttribute(False))
-            propertyAttributes.AddAttribute(resource.Alarm, New JsonVisibleAttribute(False))
+            propertyAttributes.AddAttribute(resource.AlarmProperty, New JsonVisibleAttribute(False))
 
             ' In this context ObjectName is written as "name".
             propertyAttributes.AddAttribute(resource.ObjectName, New JsonPropertyNameAttribute("name"))
@@ -143,7 +143,7 @@ Namespace Configuration.IP2.Synchronization.SmartSense
             propertyAttributes.AddAttribute(resource.CovMinSendTime, New JsonVisibleAttribute(True))
             propertyAttributes.AddAttribute(resource.CovPeriod, New JsonVisibleAttribute(True))
             propertyAttributes.AddAttribute(resource.CovIncrement, New JsonVisibleAttribute(True))
-            propertyAttributes.AddAttribute(resource.Alarm, New JsonVisibleAttribute(True))
+            propertyAttributes.AddAttribute(resource.AlarmProperty, New JsonVisibleAttribute(True))
         End Sub
 
 #End Region

@@ -42,7 +42,7 @@ Namespace Configuration.IP2.Synchronization.SmartSense
             Select Case True
                 Case prop Is ObjectToWrite.ObjectUnit
                     ' Units are written only for analog input objects.
-                    Return ObjectToWrite.ObjectType = ObjectType.ANALOG_INPUT_OBJECT
+                    Return ObjectToWrite.ObjectType = ObjectType.AnalogInput
                 Case Else
                     Return True
             End Select
@@ -73,7 +73,7 @@ Namespace Configuration.IP2.Synchronization.SmartSense
         ''' <param name="rootNode">The root Json node</param>
         Private Sub WriteStateTexts(rootNode As Newtonsoft.Json.Linq.JContainer)
             ' Only DiscreteIn inputs carry state texts, and other input types get no "state-text".
-            If ObjectToWrite.InputType.Value = SmartSenseInputType.DiscreteIn Then
+            If ObjectToWrite.InputType.Value = SmartSenseInputType.Motion Then
                 ' Get and write the list of state texts.
                 Dim stateTextArray = GetStateTextArray()
                 ' An empty array writes no "state-text" property at all.

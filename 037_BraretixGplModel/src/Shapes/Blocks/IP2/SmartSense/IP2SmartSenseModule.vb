@@ -88,7 +88,7 @@ Namespace Shapes.Blocks.IP2.SmartSense
         ''' <summary>
         ''' The limit ports belong to the input resource of their sensor, as the alarm setpoint does.
         ''' </summary>
-        Public Overrides Function GetInputResourceFromPort(port As Port) As SmartSenseObjectResource
+        Public Overrides Function GetInputResourceFromPort(port As Port) As Configuration.IP.SmartSense.SmartSenseObjectResource
             For Each sensor In AlarmLimitSensors
                 If {"AlarmHighLimit", "AlarmLowLimit", "AlarmDeadband"}.Any(Function(suffix) port IsNot Nothing AndAlso port Is Me.InputPorts(sensor & suffix)) Then
                     Return MyBase.GetInputResourceFromPort(CType(Me.InputPorts(sensor & "AlarmSetpoint"), Port))
