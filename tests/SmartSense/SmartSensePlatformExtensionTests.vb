@@ -22,4 +22,11 @@ Public Class SmartSensePlatformExtensionTests
         Assert.Null(SmartSenseStandardImageSetsManager.GetEnumerationDefaultImageSet("none"))
     End Sub
 
+    <Fact>
+    Public Sub IP2ApplicationExtensionRegistersTheIP2SmartSenseExtensionForTheIP2Platform()
+        DirectCast(New Braretix.Gpl.UI.UIPlatforms.IP2.SmartSense.IP2SmartSenseApplicationExtension(Nothing), Braretix.Gpl.UI.IApplicationExtension).Register()
+
+        Assert.Contains(GetType(Braretix.Gpl.Model.Platforms.IP2.SmartSense.IP2SmartSensePlatformExtension), Braretix.Gpl.Model.Platforms.Platform.GetExtensionsForPlatformType(GetType(Braretix.Gpl.Model.Platforms.IP2.IP2Platform)))
+    End Sub
+
 End Class
