@@ -41,7 +41,7 @@ Namespace Configuration.IP2.SmartSense.Default
 			End Get
 		End Property
 
-		Public ReadOnly Property Id() As String
+		Public ReadOnly Property Id() As String Implements IGfxConfigurableObject.Id
 			Get
 				Return Me.GetResourceConfigurationId()
 			End Get
@@ -101,7 +101,7 @@ Namespace Configuration.IP2.SmartSense.Default
 			End Get
 		End Property
 
-		<ValueRepresentation(Braretix.[Shared].Properties.ValueRepresentation.RadioButtons)>
+		<ValueRepresentation(Braretix.[Shared].Properties.ValueRepresentation.[Enum])>
 		Public Overrides ReadOnly Property TemperatureSetpointLimitMode As GenericProperty(Of SmartSenseLimitMode)
 			Get
 				Return MyBase.TemperatureSetpointLimitMode
@@ -143,7 +143,7 @@ Namespace Configuration.IP2.SmartSense.Default
 		''' Requests are built in this order: basic configuration, menu logo, then rolling image.
 		''' Any request that could not be built is left out.
 		''' </summary>
-		Public Overloads Function ProvideWriteRequests() As List(Of IP2ConfigurationRequest)
+		Public Overloads Function ProvideWriteRequests() As List(Of IP2ConfigurationRequest) Implements IIP2Resource.ProvideWriteRequests
 			Dim createdRequests = New List(Of IP2ConfigurationRequest)
 
 			Dim basicWriteRequest = Me.CreateDeviceConfigurationWriteRequest()
@@ -187,7 +187,7 @@ Namespace Configuration.IP2.SmartSense.Default
 		End Function
 
 
-		Public Overloads Function ProvideReadRequests() As List(Of IP2ConfigurationRequest)
+		Public Overloads Function ProvideReadRequests() As List(Of IP2ConfigurationRequest) Implements IIP2Resource.ProvideReadRequests
 			Dim createdRequests = New List(Of IP2ConfigurationRequest)
 
 			Dim basicReadRequest = Me.CreateDeviceConfigurationReadRequest()
@@ -224,7 +224,7 @@ Namespace Configuration.IP2.SmartSense.Default
 			Return New IP2ConfigurationRequest(requestCreationInfo, requestContext)
 		End Function
 
-		Public Overloads Function ProvideDeleteRequests() As List(Of IP2ConfigurationRequest)
+		Public Overloads Function ProvideDeleteRequests() As List(Of IP2ConfigurationRequest) Implements IIP2Resource.ProvideDeleteRequests
 			Dim createdRequests = New List(Of IP2ConfigurationRequest)
 
 			Dim basicDeleteRequest = Me.CreateDeviceConfigurationDeleteRequest()

@@ -90,7 +90,7 @@ Namespace Global.Braretix.Gpl.Configuration.IP2.ChangeDetection
                 Dim detail As New ChangeDetail(filename, folder, "Unexpected data", [String].Empty, String.Format("{0} Bytes", deviceConfig.Length))
                 ' The device holds data the project lacks, so the only action offered copies from
                 ' device to project.
-                info = New ChangeInfo("Unexpected data", {detail}, {ChangeSynchronizationAction.DeviceToProject})
+                info = New ChangeInfo("Unexpected data", {detail}, {ChangeSynchronizationAction.Read})
                 hasChanges = True
 
             ElseIf projectConfig IsNot Nothing AndAlso deviceConfig Is Nothing Then
@@ -105,7 +105,7 @@ Namespace Global.Braretix.Gpl.Configuration.IP2.ChangeDetection
                 ' Lenght mismatch
                 Dim detail As New ChangeDetail(filename, folder, "Data mismatch", String.Format("{0} Bytes", projectConfig.Length), String.Format("{0} Bytes", deviceConfig.Length))
                 ' The second entry is Nothing, which for an enum is its default value.
-                info = New ChangeInfo("Data mismatch", {detail}, {ChangeSynchronizationAction.DeviceToProject, Nothing})
+                info = New ChangeInfo("Data mismatch", {detail}, {ChangeSynchronizationAction.Read, Nothing})
                 hasChanges = True
 
             Else
@@ -124,7 +124,7 @@ Namespace Global.Braretix.Gpl.Configuration.IP2.ChangeDetection
                     If crcproject <> crcdevice Then
                         ' CRC mismatch
                         Dim detail As New ChangeDetail(filename, folder, "Data mismatch", String.Format("CRC={0:X4}", crcproject), String.Format("CRC={0:X4}", crcdevice))
-                        info = New ChangeInfo("Data mismatch", {detail}, {ChangeSynchronizationAction.DeviceToProject, Nothing})
+                        info = New ChangeInfo("Data mismatch", {detail}, {ChangeSynchronizationAction.Read, Nothing})
                         hasChanges = True
 
                     Else

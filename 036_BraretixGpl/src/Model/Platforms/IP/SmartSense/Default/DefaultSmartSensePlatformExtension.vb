@@ -29,7 +29,7 @@ Namespace Model.Platforms.IP.SmartSense.Default
         ''' all informations about this extension.
         ''' </value>
         ''' <remarks />
-        Private ReadOnly Property Extension As SmartSensePlatformExtension Implements ISmartSensePlatformExtensionAnnex.Extension
+        Protected Overridable ReadOnly Property ISmartSensePlatformExtensionAnnex_Extension As SmartSensePlatformExtension Implements ISmartSensePlatformExtensionAnnex.Extension
             Get
                 ' FirstOrDefault gives Nothing when the platform has no
                 ' SmartSensePlatformExtension, so callers of Extension must handle Nothing. When
