@@ -211,7 +211,7 @@ Namespace Configuration.IP2.SmartSense.Default
 		Private Function CreateDeviceConfigurationStoreImageReadRequest(requestName As String) As IP2ConfigurationRequest
 			' Nothing means the platform has no request with this name, and the caller then leaves
 			' it out.
-			Dim imageRequestInfo = DeviceRestComponent.GetComponentRequestFromObject(Of IP2Platform)(Me.DevicePlatform, Me, requestName)
+			Dim imageRequestInfo = DeviceRestComponent.GetComponentRequestFromObject(Me.DevicePlatform, Me, requestName)
 			If imageRequestInfo Is Nothing Then
 				Return Nothing
 			End If

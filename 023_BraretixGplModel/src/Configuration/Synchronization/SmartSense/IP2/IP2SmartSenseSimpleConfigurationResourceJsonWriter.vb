@@ -122,7 +122,7 @@ Public Class IP2SmartSenseSimpleConfigurationResourceJsonWriter
         For Each actionHolder As SmartSenseEntityCustomActionHolder In component.CustomActions.Value
             ' Each CustomActionId must resolve in the custom action manager before its Name can be
             ' read.
-            actions.Add(New JValue(Me.ObjectToWrite.CustomActionComponent.Value.CustomActionManager.GetCustomAction(actionHolder.CustomActionId.Value).Name.Value))
+            actions.Add(New JValue(Me.ObjectToWrite.CustomActionComponent.Value.CustomActionManager.GetCustomAction(actionHolder.ReferenceIndexProperty.Value).Name.Value))
         Next
         customActionNode.Value = actions
     End Sub
