@@ -29,4 +29,14 @@ Public Class SmartSensePlatformExtensionTests
         Assert.Contains(GetType(Braretix.Gpl.Model.Platforms.IP2.SmartSense.IP2SmartSensePlatformExtension), Braretix.Gpl.Model.Platforms.Platform.GetExtensionsForPlatformType(GetType(Braretix.Gpl.Model.Platforms.IP2.IP2Platform)))
     End Sub
 
+    <Fact>
+    Public Sub IP2ModuleTellsItsAlarmLimitPortsApart()
+        Dim block As New Braretix.Gpl.Model.Shapes.Blocks.IP2.SmartSense.IP2SmartSenseModule()
+        Dim highLimit = CType(block.InputPorts("CO2AlarmHighLimit"), Braretix.Gpl.Model.Shapes.Blocks.Port)
+
+        Assert.True(block.IsAlarmHighLimitInputPort(highLimit))
+        Assert.False(block.IsAlarmLowLimitInputPort(highLimit))
+        Assert.False(block.IsAlarmDeadbandInputPort(block.EnabledInput))
+    End Sub
+
 End Class
