@@ -69,13 +69,13 @@ Public Class SmartSenseValueConfigurationForm
     Protected Overrides Function CreateDynamicUIControl() As PropertyContainerDynamicUI
         ' The handler is attached to every dynamic UI this form creates.
         Dim dynamicUI As PropertyContainerDynamicUI = MyBase.CreateDynamicUIControl()
-        AddHandler dynamicUI.Builder.EditorCreator.EditorCreated, Sub(s, e As EditorCreatedEventArgs)
+        AddHandler dynamicUI.Builder.EditorCreator.EditorCreated, Sub(s As Object, e As EditorCreatedEventArgs)
                                                                       ' FreezeCategory and Value are read when each editor
                                                                       ' is created, so a change made after the editors
                                                                       ' exist does not reach them. The match is by
                                                                       ' reference to Value.Category.
                                                                       If FreezeCategory AndAlso e.Property Is Me.Value.Category Then
-                                                                          e.Editor.DisplayMode = PropertyEditorDisplayMode.Disabled
+                                                                          e.Editor.DisplayMode = PropertyEditorDisplayMode.Readonly
                                                                       End If
                                                                   End Sub
         Return dynamicUI
