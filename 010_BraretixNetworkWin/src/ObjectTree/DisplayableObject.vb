@@ -37,11 +37,15 @@ Public MustInherit Class DisplayableObject
       Return m_Parent
     End Get
   End Property
-  Public Overridable ReadOnly Property Image As Image Implements IDisplayableObject.Image
+  Public Overridable Property Image As Image Implements IDisplayableObject.Image
     Get
-      Return InternalGetImage()
+      Return If(m_Image, InternalGetImage())
     End Get
+    Set(value As Image)
+      m_Image = value
+    End Set
   End Property
+  Private m_Image As Image
 
   ''' <summary>
   ''' The image behind Image; an object without one returns Nothing.
@@ -142,10 +146,18 @@ Public MustInherit Class DisplayableObject
     ' DirectCast requires the child to be a DisplayableObject. Any other IDisplayableObject
     ' implementation throws InvalidCastException whenever a manager is present.
     If TreeManager IsNot Nothing Then TreeManager.NotifyObjectAdded(DirectCast(e.Element, DisplayableObject))
+    If TreeManager IsNot Nothing Then DirectCast(e.Element, DisplayableObject).OnTreeManagerChanged(Nothing, TreeManager)
+  End Sub
+
+  ''' <summary>
+  ''' Called when the object joins or leaves the tree of a manager (it is added to or removed from a parent in a tree).
+  ''' </summary>
+  Protected Overridable Sub OnTreeManagerChanged(oldTreeManager As DisplayableObjectTreeManager, newTreeManager As DisplayableObjectTreeManager)
   End Sub
 
   Protected Overridable Sub OnObjectRemoved(ByVal sender As Object, ByVal e As PowerListEventArgs(Of IDisplayableObject))
     If TreeManager IsNot Nothing Then TreeManager.NotifyObjectRemoved(DirectCast(e.Element, DisplayableObject))
+    If TreeManager IsNot Nothing Then DirectCast(e.Element, DisplayableObject).OnTreeManagerChanged(TreeManager, Nothing)
   End Sub
 
   ''' <summary>

@@ -15,10 +15,13 @@ Public Class DisplayableObjectGroup
     End Get
   End Property
 
-  Public Overrides ReadOnly Property Image As System.Drawing.Image
+  Public Overrides Property Image As System.Drawing.Image
     Get
-      Return CType(ResourceImageManager.GetResourceImage("Folder"), System.Drawing.Image)
+      Return If(MyBase.Image, CType(ResourceImageManager.GetResourceImage("Folder"), System.Drawing.Image))
     End Get
+    Set(value As System.Drawing.Image)
+      MyBase.Image = value
+    End Set
   End Property
 
   Public Sub New(ByVal parent As IDisplayableObject, ByVal displayName As String)

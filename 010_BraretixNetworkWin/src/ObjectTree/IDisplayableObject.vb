@@ -33,7 +33,7 @@ Namespace ObjectTree
         ''' <summary>
         ''' Gets the image of this object at design time.
         ''' </summary>
-        ReadOnly Property Image() As Image
+        Property Image() As Image
 
 
         ''' <summary>

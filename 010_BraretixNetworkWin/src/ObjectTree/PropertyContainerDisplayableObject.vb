@@ -13,6 +13,7 @@ Public Class PropertyContainerDisplayableObject
 
     Private m_Container As Braretix.Shared.Properties.IObjectPropertyContainer
     Private m_Image As Image
+    Private m_DisplayName As String
     Private m_UIBuilder As New DynamicUIBuilder
     Private m_RefreshTriggerProperties As New List(Of Braretix.Shared.Properties.ObjectProperty)
 
@@ -22,15 +23,26 @@ Public Class PropertyContainerDisplayableObject
 
     Public Overrides ReadOnly Property DisplayName As String
         Get
+            If m_DisplayName IsNot Nothing Then Return m_DisplayName
             ' The container must be set. A null name is shown as an empty string.
             If Container.Name Is Nothing Then Return String.Empty
             Return Container.Name
         End Get
     End Property
-    Public Overrides ReadOnly Property Image As System.Drawing.Image
+    ''' <summary>
+    ''' Shows the given name instead of the container's; the manager is told so the tree shows it.
+    ''' </summary>
+    Public Sub SetDisplayName(ByVal name As String)
+        m_DisplayName = name
+        If TreeManager IsNot Nothing Then TreeManager.NotifyObjectChanged(Me)
+    End Sub
+    Public Overrides Property Image As System.Drawing.Image
         Get
             Return m_Image
         End Get
+        Set(value As System.Drawing.Image)
+            m_Image = value
+        End Set
     End Property
     ''' <summary>
     ''' Whether the bindings of the container's properties can all be removed at once.

@@ -26,10 +26,13 @@ Public Class DisplayableVariableTreeContainer
     ''' <summary>
     ''' The image the container sets from its variable component.
     ''' </summary>
-    Public Overrides ReadOnly Property Image As Image
+    Public Overrides Property Image As Image
         Get
             Return m_Image
         End Get
+        Set(value As Image)
+            m_Image = value
+        End Set
     End Property
 
     ''' <summary>
