@@ -1,6 +1,9 @@
 Imports System.Net
 Imports System.Net.Sockets
 Imports System.Reflection
+Imports System.Text
+Imports Braretix.Gpl.Model
+Imports Braretix.Gpl.Model.Configuration.Bacnet
 Imports Braretix.Gpl.Model.Platforms
 Imports Braretix.Gpl.Model.Platforms.Bacnet
 Imports Braretix.Gpl.UI.Startup
@@ -10,12 +13,50 @@ Imports Braretix.Plugin
 
 ''' <summary>
 ''' GFX (038) connects to the BCP stand-in (stubs/BcpServer) as its "BACnet AX" server type (019) does, lists the stand-in's
-''' devices in its network explorer, and a BCP controller gets its BACnet platform (032), which sees it online.
+''' devices in its network explorer, and a BCP controller gets its BACnet platform (032), which sees it online;
+''' a project of an older model version, opened and given that platform, loses its unused default timers (021's handler).
 ''' </summary>
 Public Class BacnetAXConnectionTests
 
     <Fact>
     Public Sub GfxConnectsListsTheDevicesAndGetsTheControllersBacnetPlatform()
+        WithController1(
+            Sub(devices, platform)
+                Assert.Equal({"AHU1", "Controller1", "Gateway"}, devices.Select(Function(d) d.Name).OrderBy(Function(n) n))
+                Assert.True(Assert.IsType(Of BacnetPlatform)(platform).IsDeviceCurrentlyOnline())
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub UnusedDefaultTimersOfAnOlderProjectAreRemovedWhenItGetsItsBacnetPlatform()
+        WithController1(
+            Sub(devices, platform)
+                Dim original As New Project()
+                original.SetDevicePlatform(platform)
+                Dim first = platform.GetResourceMinimumIndex(GetType(BacnetTimerResource))
+                Dim timers = platform.GetMaximumNumberOfResource(GetType(BacnetTimerResource))
+                For index = first To first + timers - 1
+                    original.ResourceManager.CreateNextResource(GetType(BacnetTimerResource), Nothing, String.Empty, False, 0, index)
+                Next
+                Assert.Equal(timers, original.ResourceManager.GetResources(GetType(BacnetTimerResource), True).Count)
+                Using saved As New MemoryStream()
+                    ProjectStreamManager.Instance.SaveProject(saved, original, Compatibility.SerializationFormat.Xml, False)
+                    Dim xml = Encoding.UTF8.GetString(saved.ToArray())
+                    Dim older As New MemoryStream(Encoding.UTF8.GetBytes(xml.Replace(">" & Project.CurrentModelVersion & "</ModelVersion>", ">1</ModelVersion>")))
+                    Dim opened = ProjectStreamManager.Instance.OpenProject(older, Compatibility.SerializationFormat.Xml)
+                    Assert.Equal(1, opened.ModelVersion)
+                    opened.SetDevicePlatform(platform)
+
+                    Assert.Empty(opened.ResourceManager.GetResources(GetType(BacnetTimerResource), True))
+                End Using
+            End Sub)
+    End Sub
+
+    ''' <summary>
+    ''' GFX started as its start does, connected to the stand-in as through the server connection dialog; the action
+    ''' gets the devices listed and Controller1's platform.
+    ''' </summary>
+    Private Shared Sub WithController1(action As Action(Of IEnumerable(Of IDevice), Platform))
         Dim listener As New TcpListener(IPAddress.Loopback, 0)
         listener.Start()
         Dim port As Integer = CType(listener.LocalEndpoint, IPEndPoint).Port
@@ -43,10 +84,7 @@ Public Class BacnetAXConnectionTests
                 explorer.RootObject = server
                 explorer.LoadTreeView()
                 Dim devices = explorer.GetAllEntitiesOfType(Of IDevice)(server)
-
-                Assert.Equal({"AHU1", "Controller1", "Gateway"}, devices.Select(Function(d) d.Name).OrderBy(Function(n) n))
-                Dim platform = Assert.IsType(Of BacnetPlatform)(PlatformManager.GetDevicePlatform(devices.Single(Function(d) d.Name = "Controller1"), Nothing))
-                Assert.True(platform.IsDeviceCurrentlyOnline())
+                action(devices, PlatformManager.GetDevicePlatform(devices.Single(Function(d) d.Name = "Controller1"), Nothing))
             End Using
         Finally
             ' Left as before the test: the registered plug-in starters, no plug-in starter connected, no connection.
