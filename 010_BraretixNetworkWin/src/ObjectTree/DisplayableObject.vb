@@ -207,6 +207,22 @@ Public MustInherit Class DisplayableObject
     End If
   End Sub
 
+  ''' <summary>
+  ''' The message of the object's last failed validation. Setting it tells the tree manager, which
+  ''' raises ObjectErrorChanged.
+  ''' </summary>
+  Public Property ErrorMessage As String Implements IDisplayableObject.ErrorMessage
+    Get
+      Return m_ErrorMessage
+    End Get
+    Set(ByVal value As String)
+      Dim oldErrorMessage As String = m_ErrorMessage
+      m_ErrorMessage = value
+      If TreeManager IsNot Nothing Then TreeManager.NotifyObjectErrorChanged(Me, oldErrorMessage, value)
+    End Set
+  End Property
+  Private m_ErrorMessage As String
+
 #Region " Image attributes "
   Private m_ImageAttributes As New DisplayableObjectImageAttributeCollection
 

@@ -142,6 +142,9 @@ Public MustInherit Class DisplayableObjectTreeManager
   Public Event ActionInvoking(ByVal sender As Object, ByVal e As ActionInvokingEventArgs)
 
   Public Event ExpansionRequested(ByVal sender As Object, ByVal e As DisplayableObjectEventArgs)
+
+  Public Event ObjectErrorChanged(ByVal sender As Object, ByVal e As DisplayableObjectErrorChangedEventArgs)
+  Public Event ValidateRequested(ByVal sender As Object, ByVal e As DisplayableObjectEventArgs)
 #End Region
 
 #End Region
@@ -188,6 +191,16 @@ Public MustInherit Class DisplayableObjectTreeManager
   Private Function IDisplayableObject_GetDisplayControl() As System.Windows.Forms.Control Implements IDisplayableObject.GetDisplayControl
     Return Nothing
   End Function
+
+#End Region
+
+#Region " Errors "
+
+  Private ReadOnly Property IDisplayableObject_ErrorMessage() As String Implements IDisplayableObject.ErrorMessage
+    Get
+      Return Nothing
+    End Get
+  End Property
 
 #End Region
 
@@ -266,6 +279,17 @@ Public MustInherit Class DisplayableObjectTreeManager
 
   Protected Overridable Sub OnSelectionRequested(ByVal e As SelectionRequestedEventArgs)
     RaiseEvent SelectionRequested(Me, e)
+  End Sub
+
+  Public Sub NotifyObjectErrorChanged(ByVal obj As IDisplayableObject, ByVal oldErrorMessage As String, ByVal newErrorMessage As String)
+    RaiseEvent ObjectErrorChanged(Me, New DisplayableObjectErrorChangedEventArgs(obj, oldErrorMessage, newErrorMessage))
+  End Sub
+
+  ''' <summary>
+  ''' Asks the displayer to validate the object again and show its error state.
+  ''' </summary>
+  Public Sub NotifyValidateRequested(ByVal obj As IDisplayableObject)
+    RaiseEvent ValidateRequested(Me, New DisplayableObjectEventArgs(obj))
   End Sub
 
   ''' <summary>

@@ -132,6 +132,11 @@ Namespace ObjectTree
         ''' </remarks>
         Sub Rename(newName As String)
 
+        ''' <summary>
+        ''' The message of the object's last failed validation; Nothing or empty when it is valid.
+        ''' </summary>
+        ReadOnly Property ErrorMessage() As String
+
 
     End Interface
 

@@ -356,6 +356,7 @@ Public Class ObjectTreeDisplayer
             RemoveHandler Me.TreeManager.RefreshTreeRequested, AddressOf OnTreeManagerRefreshTreeRequested
             RemoveHandler Me.TreeManager.RefreshSortRequested, AddressOf OnTreeManagerRefreshSortRequested
             RemoveHandler Me.TreeManager.ExpansionRequested, AddressOf OnTreeManagerExpansionRequested
+            RemoveHandler Me.TreeManager.ValidateRequested, AddressOf OnTreeManagerValidateRequested
             Me.TreeManager.SynchronizationObject = Nothing
         End If
 
@@ -381,6 +382,7 @@ Public Class ObjectTreeDisplayer
             AddHandler Me.TreeManager.RefreshTreeRequested, AddressOf OnTreeManagerRefreshTreeRequested
             AddHandler Me.TreeManager.RefreshSortRequested, AddressOf OnTreeManagerRefreshSortRequested
             AddHandler Me.TreeManager.ExpansionRequested, AddressOf OnTreeManagerExpansionRequested
+            AddHandler Me.TreeManager.ValidateRequested, AddressOf OnTreeManagerValidateRequested
             Me.TreeManager.SynchronizationObject = Me
         End If
 
@@ -1097,7 +1099,13 @@ Public Class ObjectTreeDisplayer
         If Me.TreeManager IsNot Nothing Then
             Me.TreeManager.OnTreeValidationBegin()
         End If
+        RaiseEvent BeforeValidateNodes(Me, EventArgs.Empty)
     End Sub
+
+    ''' <summary>
+    ''' Raised before the nodes are validated on OK, so objects can clear what the last validation left.
+    ''' </summary>
+    Public Event BeforeValidateNodes(ByVal sender As Object, ByVal e As EventArgs)
 
     ''' <summary>
     ''' Called once the validation started by <see cref="BeginValidateNodes"/> is over.
@@ -1246,6 +1254,13 @@ Public Class ObjectTreeDisplayer
 
     End Sub
 
+    Private Sub OnTreeManagerValidateRequested(ByVal sender As Object, ByVal e As DisplayableObjectEventArgs)
+        Dim node As UltraTreeNode = GetNodeFromObject(e.Object)
+        If node IsNot Nothing Then
+            ValidateObjectNode(node)
+        End If
+    End Sub
+
     Private Sub OnTreeManagerExpansionRequested(ByVal sender As Object, ByVal e As DisplayableObjectEventArgs)
         Dim node As UltraTreeNode = GetNodeFromObject(e.Object)
         If node IsNot Nothing Then
@@ -1333,14 +1348,17 @@ Public Class ObjectTreeDisplayer
         ' An object that does not implement ISupportsValidation always counts as valid; one that
         ' does is invalid when Validate throws.
         Dim valid As Boolean = True
+        Dim errorMessage As String = Nothing
         If TypeOf node.Tag Is ISupportsValidation Then
             Try
                 DirectCast(node.Tag, ISupportsValidation).Validate()
             Catch ex As Exception
                 ' Invalid.
                 valid = False
+                errorMessage = ex.Message
             End Try
         End If
+        If TypeOf node.Tag Is DisplayableObject Then DirectCast(node.Tag, DisplayableObject).ErrorMessage = errorMessage
 
         ' Update list of objects in error.
         If Not (valid) AndAlso (Not (Me.m_ObjectsInError.ContainsKey(DirectCast(node.Tag, IDisplayableObject)))) Then

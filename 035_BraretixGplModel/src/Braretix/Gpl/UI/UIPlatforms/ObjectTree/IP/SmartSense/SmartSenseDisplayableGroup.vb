@@ -482,7 +482,7 @@ Namespace Global.Braretix.Gpl.UI.UIPlatforms.ObjectTree.IP.SmartSense
         ''' </summary>
         Private ReadOnly Property HasErrors() As Boolean
             Get
-                Return m_CompilationErrors.Any(Function(e) e.Severity = ErrorSeverity.CriticalError) OrElse m_ValidationErrors.Any(Function(e) e.Severity = ErrorSeverity.CriticalError)
+                Return m_CompilationErrors.Any(Function(e) e.Severity = ErrorSeverity.Critical) OrElse m_ValidationErrors.Any(Function(e) e.Severity = ErrorSeverity.Critical)
             End Get
         End Property
 
@@ -494,7 +494,7 @@ Namespace Global.Braretix.Gpl.UI.UIPlatforms.ObjectTree.IP.SmartSense
 
         Private ReadOnly Property HasMessages() As Boolean
             Get
-                Return m_CompilationErrors.Any(Function(e) e.Severity = ErrorSeverity.Info) OrElse m_ValidationErrors.Any(Function(e) e.Severity = ErrorSeverity.Info)
+                Return m_CompilationErrors.Any(Function(e) e.Severity = ErrorSeverity.Message) OrElse m_ValidationErrors.Any(Function(e) e.Severity = ErrorSeverity.Message)
             End Get
         End Property
 #End Region
