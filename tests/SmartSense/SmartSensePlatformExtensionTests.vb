@@ -30,6 +30,13 @@ Public Class SmartSensePlatformExtensionTests
     End Sub
 
     <Fact>
+    Public Sub IPApplicationExtensionRegistersTheSmartSenseExtensionForTheIPPlatform()
+        DirectCast(New Braretix.Gpl.UI.UIPlatforms.IP.SmartSense.SmartSenseApplicationExtension(Nothing), Braretix.Gpl.UI.IApplicationExtension).Register()
+
+        Assert.Contains(GetType(SmartSensePlatformExtension), Braretix.Gpl.Model.Platforms.Platform.GetExtensionsForPlatformType(GetType(Braretix.Gpl.Model.Platforms.IP.IPPlatform)))
+    End Sub
+
+    <Fact>
     Public Sub IP2ModuleTellsItsAlarmLimitPortsApart()
         Dim block As New Braretix.Gpl.Model.Shapes.Blocks.IP2.SmartSense.IP2SmartSenseModule()
         Dim highLimit = CType(block.InputPorts("CO2AlarmHighLimit"), Braretix.Gpl.Model.Shapes.Blocks.Port)
