@@ -22,6 +22,22 @@ Namespace Configuration.IP
     End Sub
 
     ''' <summary>
+    ''' True when the catalogue module with this identifier has a light output of the DALI type, the
+    ''' one whose control gears are addressed one by one. An unknown identifier gives False.
+    ''' </summary>
+    Public Shared Function IsAddressableLightOutputType(moduleIdentifier As Integer) As Boolean
+      Dim moduleInfo As LightAndSunblindModuleInfo = LightAndSunblindModuleManager.GetLightAndSunblindModule(moduleIdentifier)
+      If moduleInfo Is Nothing Then
+        Return False
+      End If
+
+      Dim outputType As Integer
+      Return moduleInfo.LightOutputs.Any(Function(o) o.LightOutputProperties.Any(Function(p) String.Equals(p.BoundProperty, "OutputType", StringComparison.InvariantCultureIgnoreCase) AndAlso
+                                                                                      Integer.TryParse(CStr(p.DefaultValue), outputType) AndAlso
+                                                                                      outputType = LightAndSunblindOutputType.LightDALI))
+    End Function
+
+    ''' <summary>
     ''' Each property is configured in its own Try, so one failing entry is logged and the rest are
     ''' still applied.
     ''' </summary>

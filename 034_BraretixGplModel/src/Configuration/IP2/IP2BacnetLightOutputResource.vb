@@ -115,6 +115,23 @@ Namespace Configuration.IP2
             End Get
         End Property
 
+        ''' <summary>
+        ''' Key of the DALI control gear driven by this output, picked from the gears read off the
+        ''' device. Hidden until the module catalogue shows it for addressable outputs.
+        ''' </summary>
+        <Browsable(False)>
+        Public ReadOnly Property DaliControlGearInstance As GenericProperty(Of String)
+            Get
+                Return DirectCast(Me.Properties("DaliControlGearInstance"), GenericProperty(Of String))
+            End Get
+        End Property
+
+        Protected Overrides Sub InitializeProperties()
+            MyBase.InitializeProperties()
+            Me.Properties.Add(New GenericProperty(Of String)(Me, "DaliControlGearInstance", String.Empty))
+            Me.Save()
+        End Sub
+
         Public ReadOnly Property IdentityFamily As String Implements IIdentityKeyDriven.IdentityFamily
             Get
                 ' The family uses the BacnetIPObjectResource type name, not this class's name, so
