@@ -161,6 +161,7 @@ Partial Public Class IP2ResourceConfigurationManager
       '
       dynamicUIControl.UICustomizationHandlers.Add(New Braretix.Gpl.UI.UIPlatforms.IP.IP2DynamicUIObjectPropertyContainerIdentityKeyValidationCustomizationHandler(dynamicUIControl))
       dynamicUIControl.UICustomizationHandlers.Add(New IP2DynamicUINetworkPolicyAddAndConfigureCustomizationHandler(dynamicUIControl))
+      dynamicUIControl.UICustomizationHandlers.Add(New IP2DynamicUILightAndSunblindDaliControlGearCustomizationHandler(dynamicUIControl))
       dynamicUIControl.UICustomizationHandlers.Add(New Braretix.Gpl.UI.UIPlatforms.IP.IP2DynamicUINetworkValueTargetValidationCustomizationHandler(dynamicUIControl))
       dynamicUIControl.UICustomizationHandlers.Add(New Braretix.Gpl.UI.UIPlatforms.IP.IP2DynamicUINetworkValuePropertyIDValidationCustomizationHandler(dynamicUIControl))
       '
