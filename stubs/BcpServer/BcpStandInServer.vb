@@ -576,10 +576,11 @@ Public Class BcpStandInServer
 
     ''' <summary>
     ''' Copies a Net, Fol or Dev element with only the requested attributes, down to the given depth (0: all).
-    ''' AllLonDevices lists the devices of the node directly under it, without folders.
+    ''' AllLonDevices lists the devices of the node directly under it, without folders, with all their LON attributes (the LON
+    ''' client asks only for the first ten properties but reads its devices' program id, neuron id, addresses and object count).
     ''' </summary>
     Private Shared Function CopyNode(node As XElement, properties As HashSet(Of String), mode As DatabaseTreeBuildMode, depth As Integer) As XElement
-        Dim copy As New XElement(node.Name, node.Attributes().Where(Function(x) properties.Contains(x.Name.LocalName)))
+        Dim copy As New XElement(node.Name, node.Attributes().Where(Function(x) mode = DatabaseTreeBuildMode.AllLonDevices OrElse properties.Contains(x.Name.LocalName)))
         If depth = 1 Then Return copy
         If mode = DatabaseTreeBuildMode.AllLonDevices Then
             For Each device As XElement In node.Descendants("Dev")

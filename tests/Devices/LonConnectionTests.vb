@@ -1,3 +1,5 @@
+Imports System.Net
+Imports System.Net.Sockets
 Imports System.Reflection
 Imports System.Reflection.Emit
 Imports Braretix.Gpl.UI.Startup
@@ -21,6 +23,31 @@ Public Class LonConnectionTests
                 Return handler
             End Function)
         Assert.Equal({"Controller1", "Controller2"}, devices.OrderBy(Function(n) n))
+    End Sub
+
+    <Fact>
+    Public Sub GfxOpensTheLonAXStationAndListsItsDevices()
+        Dim listener As New TcpListener(IPAddress.Loopback, 0)
+        listener.Start()
+        Dim port As Integer = CType(listener.LocalEndpoint, IPEndPoint).Port
+        listener.Stop()
+        Dim folder As String = Path.GetFullPath(Path.Combine(ProgramRun.Beside(""), "..", "..", "..", "stubs", "BcpServer", "bin", "Debug"))
+        Dim standIn = Process.Start(New ProcessStartInfo("mono", String.Format("""{0}"" --port {1} --station ""{2}""", Path.Combine(folder, "BcpServer.exe"), port, Path.Combine(folder, "LonStandIn.xml"))) With {.UseShellExecute = False, .RedirectStandardOutput = True})
+        standIn.StandardOutput.ReadLine()
+        Try
+            Dim devices = ConnectAndList(
+                Function()
+                    Dim handler As New LonAXConnectionHandler()
+                    CType(handler, IDirectConnectionHandler).Initialize()
+                    For Each entry In {({"txtAddress", "127.0.0.1"}), ({"txtPort", port.ToString()}), ({"txtUsername", "admin"}), ({"txtPassword", "admin"})}
+                        handler.Controls.Find(entry(0), True).Single().Text = entry(1)
+                    Next
+                    Return handler
+                End Function)
+            Assert.Equal({"Controller1", "Controller2"}, devices.OrderBy(Function(n) n))
+        Finally
+            standIn.Kill()
+        End Try
     End Sub
 
     ''' <summary>
