@@ -537,7 +537,8 @@ Public Class BcpStandInServer
                         If (request.Recursive OrElse Not relative.Contains("\")) AndAlso (String.IsNullOrEmpty(request.Filter) OrElse IO.Path.GetFileName(relative) Like request.Filter) Then files.Add(relative)
                     Next
                 End SyncLock
-                If files.Count = 0 AndAlso folders.Count = 0 Then Return Failure(DatabaseResponseCode.FileError)
+                ' An empty folder does not exist: a LON station says so, a BACnet one answers a file error (as each client expects).
+                If files.Count = 0 AndAlso folders.Count = 0 Then Return Failure(If(m_Station.FieldBuses.Contains(FieldBusType.Lon), DatabaseResponseCode.DatabaseDirectoryDoesNotExist, DatabaseResponseCode.FileError))
                 Return New ListFilesAndFoldersSuccessResponse With {.Folders = folders.ToArray(), .Files = files.ToArray()}
 
             Case DatabaseServiceType.DeleteFileFolder
