@@ -2,7 +2,7 @@
 ' frames the client writes (24-byte header: sequence number, total length, request flag; then the payload:
 ' service class, service, members encoded by 028's BcpEncoder) for the Database services the client opens a
 ' session with: session settings, challenge and digest authentication, server and user info, network tree,
-' node info, device state, database object value (a node's Slot elements), device property read, station file list, read, write and delete; and the BACnet field bus services ReadProperty, WriteProperty,
+' node info (a LON station's tree: its devices with their LON attributes), device state, database object value (a node's Slot elements), device property read, station file list, read, write and delete; and the BACnet field bus services ReadProperty, WriteProperty,
 ' ReadPropertyMultiple, AtomicReadFile and AtomicWriteFile (stream access) on the station's devices, whose program
 ' objects carry out the program changes written to them. Other field bus services are answered ServiceNotImplemented.
 Imports System.Net

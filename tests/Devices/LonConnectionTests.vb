@@ -8,8 +8,8 @@ Imports Braretix.Network.Data
 Imports Braretix.Plugin
 
 ''' <summary>
-''' GFX (038) connects to the LNS stand-in (stubs/LNS) as its "LNS" server type (019) does and lists the stand-in network's
-''' devices in its network explorer.
+''' GFX (038) connects to the LNS stand-in (stubs/LNS) as its "LNS" server type (019) does, and to the BCP stand-in's LON
+''' station (stubs/BcpServer) as its "LonWorks AX" server type does, and lists the network's devices in its network explorer.
 ''' </summary>
 Public Class LonConnectionTests
 
