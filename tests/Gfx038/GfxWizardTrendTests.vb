@@ -1,18 +1,21 @@
+Imports System.Net
+Imports System.Net.Sockets
 Imports System.Reflection
 Imports System.Windows.Forms
 Imports Braretix.Gpl.Model
 Imports Braretix.Gpl.UI
+Imports Braretix.Gpl.UI.Startup
+Imports Braretix.Gpl.UI.Utils
+Imports Braretix.Network.Data
+Imports Braretix.Plugin
 
 ''' <summary>013's wizard and trend-log chart opened from the GFX program (038), in-process under Xvfb.</summary>
 Public Class GfxWizardTrendTests
 
     <Fact>
     Public Sub TheSynchronizeWizardShowsItsFirstPage()
-        Using main As New Forms.Main()
-            main.Show()
-            Application.DoEvents()
-            Dim app = CType(GetType(Forms.Main).GetField("m_MainUI", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(main), GplApplication)
-            app.CreateNewProject(False)
+        WithController1(
+            Sub(main, app)
             Dim firstPage As Control = Nothing
             ' The wizard is modal: it is looked at and cancelled from inside its own loop.
             main.BeginInvoke(New MethodInvoker(
@@ -25,16 +28,13 @@ Public Class GfxWizardTrendTests
 
             Assert.NotNull(firstPage)
             Assert.Empty(Application.OpenForms.OfType(Of UIPlatforms.Synchronization.Synchronization)())
-        End Using
+            End Sub)
     End Sub
 
     <Fact>
     Public Sub ALiveTrendLogBlockShowsItsChart()
-        Using main As New Forms.Main()
-            main.Show()
-            Application.DoEvents()
-            Dim app = CType(GetType(Forms.Main).GetField("m_MainUI", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(main), GplApplication)
-            app.CreateNewProject(False)
+        WithController1(
+            Sub(main, app)
             Dim block As New Shapes.Blocks.LiveTrendLog()
             CType(app.ProjectManager.Project.Documents(0), DrawingDocument).Shapes.Add(block)
             ' As the UI platform's "Live Trend Log" action opens it.
@@ -48,7 +48,57 @@ Public Class GfxWizardTrendTests
                 trendLog.Close()
                 Assert.True(trendLog.IsDisposed)
             End Using
-        End Using
+            End Sub)
+    End Sub
+
+    ''' <summary>
+    ''' GFX's main window with a new project, connected (as in tests/Devices/BacnetAXConnectionTests) to the BCP stand-in's
+    ''' Controller1, so that the window has its BACnet device platform.
+    ''' </summary>
+    Private Shared Sub WithController1(action As Action(Of Form, GplApplication))
+        Dim listener As New TcpListener(IPAddress.Loopback, 0)
+        listener.Start()
+        Dim port As Integer = CType(listener.LocalEndpoint, IPEndPoint).Port
+        listener.Stop()
+        Dim exe As String = Path.GetFullPath(Path.Combine(ProgramRun.Beside(""), "..", "..", "..", "stubs", "BcpServer", "bin", "Debug", "BcpServer.exe"))
+        Dim standIn = Process.Start(New ProcessStartInfo("mono", """" & exe & """ --port " & port) With {.UseShellExecute = False, .RedirectStandardOutput = True})
+        standIn.StandardOutput.ReadLine()
+        Dim runtime = GplApplicationRuntimeManager.Instance
+        Dim server As IObjectServer = Nothing
+        Dim starterTypes = CType(GetType(PluginStartupManager).GetField("m_StarterTypes", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing), List(Of Type))
+        Dim startersBefore = starterTypes.ToList()
+        starterTypes.Clear()
+        Dim connected = GetType(ApplicationRuntimeManager).GetField("ObjectServerConnectedEvent", BindingFlags.NonPublic Or BindingFlags.Instance)
+        Dim windows = connected.GetValue(runtime)
+        Try
+            GetType(GplApplicationRuntimeManager).GetMethod("OnStartingApplication", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(runtime, Nothing)
+            Using handler As New BacnetAXConnectionHandler(), explorer As New NetworkExplorer(), main As New Forms.Main()
+                main.Show()
+                Application.DoEvents()
+                connected.SetValue(runtime, Nothing) ' the window takes Controller1 below, without asking which device
+                CType(handler, IDirectConnectionHandler).Initialize()
+                For Each entry In {({"txtAddress", "127.0.0.1"}), ({"txtPort", port.ToString()}), ({"txtUsername", "admin"}), ({"txtPassword", "admin"})}
+                    handler.Controls.Find(entry(0), True).Single().Text = entry(1)
+                Next
+                server = handler.Connect(runtime)
+                explorer.RootObject = server
+                explorer.LoadTreeView()
+                Dim app = CType(GetType(Forms.Main).GetField("m_MainUI", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(main), GplApplication)
+                app.CreateNewProject(False)
+                GetType(GplApplication).GetField("m_ObjectServer", BindingFlags.Instance Or BindingFlags.NonPublic).SetValue(app, server) ' as its connection context gives it
+                app.ConnectToDevice(explorer.GetAllEntitiesOfType(Of IDevice)(server).Single(Function(d) d.Name = "Controller1"), True, False, True)
+                action(main, app)
+                server.CloseConnection() ' while the window that hears of it is open
+                server = Nothing
+            End Using
+        Finally
+            starterTypes.Clear()
+            starterTypes.AddRange(startersBefore)
+            connected.SetValue(runtime, windows)
+            GetType(ApplicationRuntimeManager).GetField("m_PluginStarter", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(runtime, Nothing)
+            server?.CloseConnection()
+            standIn.Kill()
+        End Try
     End Sub
 
     Private Shared Function FindVisible(Of T As Control)(parent As Control) As T
