@@ -16,18 +16,18 @@ Public Class GfxWizardTrendTests
     Public Sub TheSynchronizeWizardShowsItsFirstPage()
         WithController1(
             Sub(main, app)
-            Dim firstPage As Control = Nothing
-            ' The wizard is modal: it is looked at and cancelled from inside its own loop.
-            main.BeginInvoke(New MethodInvoker(
-                Sub()
-                    Dim wizard = Application.OpenForms.OfType(Of UIPlatforms.Synchronization.Synchronization)().Single()
-                    firstPage = FindVisible(Of UIPlatforms.Synchronization.Selection)(wizard)
-                    wizard.Close()
-                End Sub))
-            app.Synchronize(main)
+                Dim firstPage As Control = Nothing
+                ' The wizard is modal: it is looked at and cancelled from inside its own loop.
+                main.BeginInvoke(New MethodInvoker(
+                    Sub()
+                        Dim wizard = Application.OpenForms.OfType(Of UIPlatforms.Synchronization.Synchronization)().Single()
+                        firstPage = FindVisible(Of UIPlatforms.Synchronization.Selection)(wizard)
+                        wizard.Close()
+                    End Sub))
+                app.Synchronize(main)
 
-            Assert.NotNull(firstPage)
-            Assert.Empty(Application.OpenForms.OfType(Of UIPlatforms.Synchronization.Synchronization)())
+                Assert.NotNull(firstPage)
+                Assert.Empty(Application.OpenForms.OfType(Of UIPlatforms.Synchronization.Synchronization)())
             End Sub)
     End Sub
 
@@ -35,19 +35,17 @@ Public Class GfxWizardTrendTests
     Public Sub ALiveTrendLogBlockShowsItsChart()
         WithController1(
             Sub(main, app)
-            Dim block As New Shapes.Blocks.LiveTrendLog()
-            CType(app.ProjectManager.Project.Documents(0), DrawingDocument).Shapes.Add(block)
-            ' As the UI platform's "Live Trend Log" action opens it.
-            Using trendLog As New Forms.TrendLogView() With {.Application = app, .LiveTrendLogBlock = block, .Owner = main}
-                trendLog.Show()
+                Dim block As New Shapes.Blocks.LiveTrendLog()
+                CType(app.ProjectManager.Project.Documents(0), DrawingDocument).Shapes.Add(block)
+                ' The UI platform's "Live Trend Log" action on the block.
+                app.UIPlatform.GetType().GetMethod("OnViewLiveTrendLog", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(app.UIPlatform, {Nothing, block})
                 Application.DoEvents()
 
-                Dim chart = trendLog.Controls.Find("TrendLogControl1", True).Single()
-                Assert.True(chart.Visible)
+                Dim trendLog = Application.OpenForms.OfType(Of Forms.TrendLogView)().Single()
+                Assert.True(trendLog.Controls.Find("TrendLogControl1", True).Single().Visible)
                 Assert.Equal(block.NumberOfInputs, trendLog.TrendLogManager.Series.Count)
                 trendLog.Close()
                 Assert.True(trendLog.IsDisposed)
-            End Using
             End Sub)
     End Sub
 
