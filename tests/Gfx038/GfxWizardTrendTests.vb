@@ -16,17 +16,18 @@ Public Class GfxWizardTrendTests
     Public Sub TheSynchronizeWizardShowsItsFirstPage()
         WithController1(
             Sub(main, app)
-                Dim firstPage As Control = Nothing
+                Dim singleDeviceOffered As Boolean
                 ' The wizard is modal: it is looked at and cancelled from inside its own loop.
                 main.BeginInvoke(New MethodInvoker(
                     Sub()
                         Dim wizard = Application.OpenForms.OfType(Of UIPlatforms.Synchronization.Synchronization)().Single()
-                        firstPage = FindVisible(Of UIPlatforms.Synchronization.Selection)(wizard)
+                        ' The first page offers the connected (online) device on its own.
+                        singleDeviceOffered = FindVisible(Of UIPlatforms.Synchronization.Selection)(wizard).Controls.Find("rbDownload", True).Single().Visible
                         wizard.Close()
                     End Sub))
                 app.Synchronize(main)
 
-                Assert.NotNull(firstPage)
+                Assert.True(singleDeviceOffered)
                 Assert.Empty(Application.OpenForms.OfType(Of UIPlatforms.Synchronization.Synchronization)())
             End Sub)
     End Sub
