@@ -1,0 +1,112 @@
+Imports System.Net
+Imports System.Net.Sockets
+Imports System.Reflection
+Imports System.Windows.Forms
+Imports Braretix.Gpl.Model
+Imports Braretix.Gpl.UI
+Imports Braretix.Gpl.UI.Startup
+Imports Braretix.Gpl.UI.Utils
+Imports Braretix.Network.Data
+Imports Braretix.Plugin
+
+''' <summary>013's wizard and trend-log chart opened from the GFX program (038), in-process under Xvfb.</summary>
+Public Class GfxWizardTrendTests
+
+    <Fact>
+    Public Sub TheSynchronizeWizardShowsItsFirstPage()
+        WithController1(
+            Sub(main, app)
+                Dim singleDeviceOffered As Boolean
+                ' The wizard is modal: it is looked at and cancelled from inside its own loop.
+                main.BeginInvoke(New MethodInvoker(
+                    Sub()
+                        Dim wizard = Application.OpenForms.OfType(Of UIPlatforms.Synchronization.Synchronization)().Single()
+                        ' The first page offers the connected (online) device on its own.
+                        singleDeviceOffered = FindVisible(Of UIPlatforms.Synchronization.Selection)(wizard).Controls.Find("rbDownload", True).Single().Visible
+                        wizard.Close()
+                    End Sub))
+                app.Synchronize(main)
+
+                Assert.True(singleDeviceOffered)
+                Assert.Empty(Application.OpenForms.OfType(Of UIPlatforms.Synchronization.Synchronization)())
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub ALiveTrendLogBlockShowsItsChart()
+        WithController1(
+            Sub(main, app)
+                Dim block As New Shapes.Blocks.LiveTrendLog()
+                CType(app.ProjectManager.Project.Documents(0), DrawingDocument).Shapes.Add(block)
+                ' The UI platform's "Live Trend Log" action on the block.
+                app.UIPlatform.GetType().GetMethod("OnViewLiveTrendLog", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(app.UIPlatform, {Nothing, block})
+                Application.DoEvents()
+
+                Dim trendLog = Application.OpenForms.OfType(Of Forms.TrendLogView)().Single()
+                Assert.True(trendLog.Controls.Find("TrendLogControl1", True).Single().Visible)
+                Assert.Equal(block.NumberOfInputs, trendLog.TrendLogManager.Series.Count)
+                trendLog.Close()
+                Assert.True(trendLog.IsDisposed)
+            End Sub)
+    End Sub
+
+    ''' <summary>
+    ''' GFX's main window with a new project, connected (as in tests/Devices/BacnetAXConnectionTests) to the BCP stand-in's
+    ''' Controller1, so that the window has its BACnet device platform.
+    ''' </summary>
+    Private Shared Sub WithController1(action As Action(Of Form, GplApplication))
+        Dim listener As New TcpListener(IPAddress.Loopback, 0)
+        listener.Start()
+        Dim port As Integer = CType(listener.LocalEndpoint, IPEndPoint).Port
+        listener.Stop()
+        Dim exe As String = Path.GetFullPath(Path.Combine(ProgramRun.Beside(""), "..", "..", "..", "stubs", "BcpServer", "bin", "Debug", "BcpServer.exe"))
+        Dim standIn = Process.Start(New ProcessStartInfo("mono", """" & exe & """ --port " & port) With {.UseShellExecute = False, .RedirectStandardOutput = True})
+        standIn.StandardOutput.ReadLine()
+        Dim runtime = GplApplicationRuntimeManager.Instance
+        Dim server As IObjectServer = Nothing
+        Dim starterTypes = CType(GetType(PluginStartupManager).GetField("m_StarterTypes", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing), List(Of Type))
+        Dim startersBefore = starterTypes.ToList()
+        starterTypes.Clear()
+        Dim connected = GetType(ApplicationRuntimeManager).GetField("ObjectServerConnectedEvent", BindingFlags.NonPublic Or BindingFlags.Instance)
+        Dim windows = connected.GetValue(runtime)
+        Try
+            GetType(GplApplicationRuntimeManager).GetMethod("OnStartingApplication", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(runtime, Nothing)
+            Using handler As New BacnetAXConnectionHandler(), explorer As New NetworkExplorer(), main As New Forms.Main()
+                main.Show()
+                Application.DoEvents()
+                connected.SetValue(runtime, Nothing) ' the window takes Controller1 below, without asking which device
+                CType(handler, IDirectConnectionHandler).Initialize()
+                For Each entry In {({"txtAddress", "127.0.0.1"}), ({"txtPort", port.ToString()}), ({"txtUsername", "admin"}), ({"txtPassword", "admin"})}
+                    handler.Controls.Find(entry(0), True).Single().Text = entry(1)
+                Next
+                server = handler.Connect(runtime)
+                explorer.RootObject = server
+                explorer.LoadTreeView()
+                Dim app = CType(GetType(Forms.Main).GetField("m_MainUI", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(main), GplApplication)
+                app.CreateNewProject(False)
+                GetType(GplApplication).GetField("m_ObjectServer", BindingFlags.Instance Or BindingFlags.NonPublic).SetValue(app, server) ' as its connection context gives it
+                app.ConnectToDevice(explorer.GetAllEntitiesOfType(Of IDevice)(server).Single(Function(d) d.Name = "Controller1"), True, False, True)
+                action(main, app)
+                server.CloseConnection() ' while the window that hears of it is open
+                server = Nothing
+            End Using
+        Finally
+            starterTypes.Clear()
+            starterTypes.AddRange(startersBefore)
+            connected.SetValue(runtime, windows)
+            GetType(ApplicationRuntimeManager).GetField("m_PluginStarter", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(runtime, Nothing)
+            server?.CloseConnection()
+            standIn.Kill()
+        End Try
+    End Sub
+
+    Private Shared Function FindVisible(Of T As Control)(parent As Control) As T
+        For Each child As Control In parent.Controls
+            If TypeOf child Is T AndAlso child.Visible Then Return CType(child, T)
+            Dim found = FindVisible(Of T)(child)
+            If found IsNot Nothing Then Return found
+        Next
+        Return Nothing
+    End Function
+
+End Class
