@@ -25,6 +25,7 @@ Public Class IP2SmartSenseApplicationExtension
 
 	Private Sub Register() Implements IApplicationExtension.Register
     Platform.RegisterPlatformExtension(GetType(Global.Braretix.Gpl.Model.Platforms.IP2.IP2Platform), GetType(Global.Braretix.Gpl.Model.Platforms.IP2.SmartSense.IP2SmartSensePlatformExtension))
+    UIPlatform.RegisterPlatformExtension(GetType(Global.Braretix.Gpl.UI.UIPlatforms.IP2.IP2UIPlatform), GetType(Global.Braretix.Gpl.UI.UIPlatforms.IP.SmartSense.SmartSenseUIPlatformExtension))
 	End Sub
 
 	Private Sub Unregister() Implements IApplicationExtension.Unregister

@@ -25,6 +25,7 @@ Public Class IP2DefaultSmartSenseApplicationExtension
 
 	Private Sub Register() Implements IApplicationExtension.Register
     Platform.RegisterPlatformExtension(GetType(Global.Braretix.Gpl.Model.Platforms.IP2.IP2Platform), GetType(Global.Braretix.Gpl.Model.Platforms.SmartSense.Default.IP2.IP2DefaultSmartSensePlatformExtension))
+    UIPlatform.RegisterPlatformExtension(GetType(Global.Braretix.Gpl.UI.UIPlatforms.IP2.IP2UIPlatform), GetType(Global.Braretix.Gpl.UI.UIPlatforms.IP.SmartSense.Default.DefaultSmartSenseUIPlatformExtension))
 	End Sub
 
 	Private Sub Unregister() Implements IApplicationExtension.Unregister
