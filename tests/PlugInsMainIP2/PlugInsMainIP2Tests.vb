@@ -44,17 +44,8 @@ Public Class PlugInsMainIP2Tests
                 GetType(GplApplication).GetField("m_UIPlatform", Flags).SetValue(app, UIPlatformManager.GetUIPlatform(GetType(IP2Platform), app))
                 app.Toolbox.RefreshToolbox()
                 app.UIPlatform.Initialize()
-                ' The tree makes an inactive network policy and SmartSense common resource in a project without them, which
-                ' their resource modes refuse (ResourceMode's guessed values): the project holds them already.
-                For Each resourceType In {GetType(Braretix.Gpl.Model.Configuration.IP2.IP2BacnetNetworkPolicyResource), GetType(IP2SmartSenseCommonResource)}
-                    Try
-                        Dim r = app.DevicePlatform.CreateResource(resourceType, 0)
-                        Console.WriteLine("DBG created " & (r IsNot Nothing))
-                    Catch ex As Exception
-                        Console.WriteLine("DBG create " & ex.ToString())
-                    End Try
-                    app.ProjectManager.Project.ResourceManager.CreateNextResource(resourceType)
-                Next
+                ' The tree makes an inactive network policy in a project without one, which the policy's resource mode refuses.
+                app.ProjectManager.Project.ResourceManager.CreateNextResource(GetType(Braretix.Gpl.Model.Configuration.IP2.IP2BacnetNetworkPolicyResource))
 
                 ' The resource tree is built as the platform's ShowObjectTree builds it (its window cannot open under Mono: the
                 ' tree's icon is a PNG icon, which Mono's Icon does not read); each plug-in group's own Add action is run.
