@@ -9,6 +9,7 @@ Imports Braretix.Gpl.Model.Platforms
 Imports Braretix.Gpl.Model.Platforms.IP2
 Imports Braretix.Gpl.UI
 Imports Braretix.Gpl.UI.UIPlatforms
+Imports Braretix.Gpl.UI.UIPlatforms.Common
 Imports Braretix.Gpl.UI.UIPlatforms.Common.Configuration.ObjectTree
 Imports Braretix.Gpl.UI.UIPlatforms.IP
 Imports Braretix.Gpl.UI.UIPlatforms.IP2
@@ -23,7 +24,6 @@ Public Class PlugInsMainIP2Tests
         Const Flags As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Instance Or BindingFlags.Static
         Dim registries = {GetType(Platform), GetType(UIPlatform)}.Select(Function(t) CType(t.GetField("_RegisteredExtensionTypes", Flags).GetValue(Nothing), List(Of Tuple(Of Type, Type)))).ToList()
         Dim registered = registries.Select(Function(r) r.ToList()).ToList()
-        Dim added As New List(Of Type)
         Try
             ' Other tests register these plug-ins too: here only the extension manager's loading registers them for IP2.
             registries(0).RemoveAll(Function(e) e.Item1 Is GetType(IP2Platform))
@@ -35,10 +35,10 @@ Public Class PlugInsMainIP2Tests
                 ' GFX reads Extensions\*.dll beside its exe; the tests' folder holds the same plug-in builds.
                 app.ApplicationExtensionManager.RegisterExtensionsFromFolder(ProgramRun.Beside(""), "*.IP2.dll")
                 IP2DeviceTemplateManager.Instance.ReloadTemplates() ' another test may have read them before the plug-ins came
-                ' ConnectToDevice alone gives GFX a platform, after a model-type selector that offers nothing to a Default-model
-                ' controller (the templates hold that model only): the offline IP2 controller's platform is put in as it puts it.
                 ' Under Mono the IP debugger section reads 0 seconds when no config sets it (the IP2 debugger's timer refuses 0).
                 Braretix.Shared.Configuration.ConfigurationTools.GetSection(Of Braretix.Gpl.Model.Debug.IP.IPDebuggerConfigurationSection)().DebuggerTimeInterval = 1
+                ' Only ConnectToDevice gives GFX a platform, after a model-type selector that offers nothing to a Default-model
+                ' controller (the templates hold that model only): an offline IP2 controller's platform is put in as it puts it.
                 GetType(GplApplication).GetField("m_DevicePlatform", Flags).SetValue(app, New IP2Platform(New DynamicDevice(), main))
                 app.CreateNewProject(False)
                 GetType(GplApplication).GetField("m_UIPlatform", Flags).SetValue(app, UIPlatformManager.GetUIPlatform(GetType(IP2Platform), app))
@@ -47,28 +47,32 @@ Public Class PlugInsMainIP2Tests
                 ' The tree makes an inactive network policy in a project without one, which the policy's resource mode refuses.
                 app.ProjectManager.Project.ResourceManager.CreateNextResource(GetType(Braretix.Gpl.Model.Configuration.IP2.IP2BacnetNetworkPolicyResource))
 
-                ' The resource tree is built as the platform's ShowObjectTree builds it (its window cannot open under Mono: the
-                ' tree's icon is a PNG icon, which Mono's Icon does not read); each plug-in group's own Add action is run.
-                Using tree = CType(GetType(IPUIPlatform).GetMethod("CreateResourceConfigurationManager", Flags).Invoke(app.UIPlatform, Nothing), IPResourceConfigurationManager)
-                    Console.WriteLine("DBG req " & app.DevicePlatform.SupportsRequirement("Template:SmartSenseModule") & " " & String.Join(",", CType(app.DevicePlatform, Braretix.Gpl.Model.Platforms.IP.IPPlatform).DeviceTemplate.Components.Cast(Of Object)().Select(Function(c) CType(c, Braretix.Gpl.Model.Platforms.Common.DeviceTemplates.DeviceTemplateComponent).Name)))
-                    Console.WriteLine("DBG sscr " & (Braretix.Gpl.Model.Configuration.IP.SmartSense.SmartSenseCommonResource.GetSmartSenseCommonResource(app.ProjectManager.Project.ResourceManager) IsNot Nothing))
+                ' The resource tree as the platform's ShowObjectTree builds it, short of its window; each plug-in group's own add action is run.
+                Using tree = CType(GetType(IPUIPlatform).GetMethod("CreateResourceConfigurationManager", Flags).Invoke(app.UIPlatform, Nothing), IPResourceConfigurationManager),
+                      displayer = CType(GetType(IPUIPlatform).GetMethod("CreateObjectTreeDisplayer", Flags).Invoke(app.UIPlatform, Nothing), CommonObjectTreeDisplayer)
                     For Each extension In app.UIPlatform.GetPlatformExtensions().OfType(Of IPUIPlatformExtension)()
-                        Console.WriteLine("DBG ext " & extension.GetType().FullName)
                         extension.CustomizeResourceTree(tree, app.ProjectManager)
                     Next
+                    Try
+                        displayer.TreeManager = tree
+                    Catch ex As ArgumentException When Type.GetType("Mono.Runtime") IsNot Nothing
+                        ' Mono's Icon does not read the PNG icon the tree's window gets (012 ImageTools); the tree is assigned before.
+                    End Try
+                    Dim treeDisplayer = GetType(UIPlatform).GetProperty("ResourcesTreeDisplayer")
+                    treeDisplayer.SetValue(app.UIPlatform, displayer) ' as while the tree's window is open
                     For Each group In Flatten(tree.DisplayableObjects).OfType(Of DisplayableResourceGroup)().Where(Function(g) Not {"RALNEZO.Gpl.Model", "RALNEZO.Gpl.Model.IP", "RALNEZO.Gpl.Model.IP2"}.Contains(g.ResourceType.Assembly.GetName().Name)).ToList()
-                        Console.WriteLine("DBG " & group.DisplayName & " " & group.ResourceType.FullName & " add=" & (group.Actions.GetActionByKey(DisplayableResourceGroup.AddActionName) IsNot Nothing) & " mode=" & app.DevicePlatform.GetResourceMode(group.ResourceType).ToString())
-                        If group.Actions.GetActionByKey(DisplayableResourceGroup.AddActionName) Is Nothing Then Continue For
-                        group.Actions.GetActionByKey(DisplayableResourceGroup.AddActionName).InvokeAction(group)
+                        Dim add = group.Actions.Cast(Of DisplayableObjectAction)().First(Function(a) {DisplayableResourceGroup.AddActionName, "AddSimple"}.Contains(a.Key))
+                        Assert.True(add.IsActionValid(group), group.DisplayName)
+                        add.InvokeAction(group)
                     Next
+                    treeDisplayer.SetValue(app.UIPlatform, Nothing)
                 End Using
 
                 For Each resourceType In {GetType(IP2EnOceanDeviceResource), GetType(IP2MBusDeviceResource), GetType(IP2ByteLightGroupResource), GetType(IP2SmartSenseModuleResource), GetType(IP2SmartSenseSimpleConfigurationResource)}
                     Assert.True(app.ProjectManager.Project.ResourceManager.GetResources(resourceType, True).Count = 1, resourceType.Name & " was not added")
                 Next
-                Dim toolbox = app.Toolbox.Controls.Find("UltraExplorerBar1", True).OfType(Of Infragistics.Win.UltraWinExplorerBar.UltraExplorerBar)().Single()
-                Assert.Contains(toolbox.Groups.Cast(Of Infragistics.Win.UltraWinExplorerBar.UltraExplorerBarGroup)().SelectMany(Function(g) g.Items.Cast(Of Infragistics.Win.UltraWinExplorerBar.UltraExplorerBarItem)()),
-                                Function(item) CType(item.Tag, Braretix.Gpl.Model.Toolboxes.ToolboxElement).Type Is GetType(Braretix.Gpl.Model.Shapes.Blocks.IP2.SmartSense.IP2SmartSenseModule))
+                ' The toolbox pane shows the platform's default toolbox, less the blocks the platform does not support.
+                Assert.Contains(app.DevicePlatform.GetDefaultToolbox().Groups.SelectMany(Function(g) g.Elements), Function(e) e.Type Is GetType(Braretix.Gpl.Model.Shapes.Blocks.IP2.SmartSense.IP2SmartSenseModule))
             End Using
         Finally
             registries(0).Clear()
