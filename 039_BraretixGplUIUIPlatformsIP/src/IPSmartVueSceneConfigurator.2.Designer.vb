@@ -239,7 +239,7 @@ Partial Class IPSmartVueSceneConfigurator
         Me.epePasswordTextSection.AutoResizePropertyNameInContainer = True
         Me.epePasswordTextSection.AutoSizeEditingControl = False
         Me.epePasswordTextSection.AutoSizePropertyName = False
-        Me.epePasswordTextSection.BindingSourceIndicatorPosition = Network.Win.PropertyEditorBindingSourceIndicatorPosition.Label
+        Me.epePasswordTextSection.BindingSourceIndicatorPosition = Network.Win.PropertyEditorBindingSourceIndicatorPosition.Right
         Me.epePasswordTextSection.DesignEditingControlsLeftOffset = 88
         Me.epePasswordTextSection.EditingControlWidth = 175
         Me.epePasswordTextSection.EditionBackColor = System.Drawing.Color.Empty
@@ -263,7 +263,7 @@ Partial Class IPSmartVueSceneConfigurator
         'BooleanPropertyEditor4
         '
         Me.BooleanPropertyEditor4.AutoResizePropertyNameInContainer = True
-        Me.BooleanPropertyEditor4.BindingSourceIndicatorPosition = Network.Win.PropertyEditorBindingSourceIndicatorPosition.Label
+        Me.BooleanPropertyEditor4.BindingSourceIndicatorPosition = Network.Win.PropertyEditorBindingSourceIndicatorPosition.Right
         Me.BooleanPropertyEditor4.BitMask = CType(0, Long)
         Me.BooleanPropertyEditor4.EditionBackColor = System.Drawing.Color.Empty
         Me.BooleanPropertyEditor4.EditionForeColor = System.Drawing.Color.Empty
@@ -279,7 +279,7 @@ Partial Class IPSmartVueSceneConfigurator
         '
         Me.NumericPropertyEditor14.AutoResizePropertyNameInContainer = True
         Me.NumericPropertyEditor14.AutoSizePropertyName = False
-        Me.NumericPropertyEditor14.BindingSourceIndicatorPosition = Network.Win.PropertyEditorBindingSourceIndicatorPosition.Label
+        Me.NumericPropertyEditor14.BindingSourceIndicatorPosition = Network.Win.PropertyEditorBindingSourceIndicatorPosition.Right
         Me.NumericPropertyEditor14.DesignEditingControlsLeftOffset = 88
         Me.NumericPropertyEditor14.EditingControlWidth = 85
         Me.NumericPropertyEditor14.EditionBackColor = System.Drawing.Color.Empty
@@ -293,14 +293,14 @@ Partial Class IPSmartVueSceneConfigurator
         Me.NumericPropertyEditor14.PropertyName = "Password:"
         Me.NumericPropertyEditor14.Size = New System.Drawing.Size(266, 25)
         Me.NumericPropertyEditor14.TabIndex = 1
-        Me.NumericPropertyEditor14.UnitsDisplayMode = Network.Win.UnitsDisplayMode.None
+        Me.NumericPropertyEditor14.UnitsDisplayMode = Network.Win.UnitsDisplayMode.ShortName
         '
         'tpePasswordSceneText
         '
         Me.tpePasswordSceneText.AllowEmptyString = True
         Me.tpePasswordSceneText.AutoResizePropertyNameInContainer = True
         Me.tpePasswordSceneText.AutoSizePropertyName = False
-        Me.tpePasswordSceneText.BindingSourceIndicatorPosition = Network.Win.PropertyEditorBindingSourceIndicatorPosition.Label
+        Me.tpePasswordSceneText.BindingSourceIndicatorPosition = Network.Win.PropertyEditorBindingSourceIndicatorPosition.Right
         Me.tpePasswordSceneText.CharacterCasing = System.Windows.Forms.CharacterCasing.Upper
         Me.tpePasswordSceneText.DesignEditingControlsLeftOffset = 88
         Me.tpePasswordSceneText.EditingControlWidth = 175
@@ -329,7 +329,7 @@ Partial Class IPSmartVueSceneConfigurator
         '
         Me.NumericPropertyEditor13.AutoResizePropertyNameInContainer = True
         Me.NumericPropertyEditor13.AutoSizePropertyName = False
-        Me.NumericPropertyEditor13.BindingSourceIndicatorPosition = Network.Win.PropertyEditorBindingSourceIndicatorPosition.Label
+        Me.NumericPropertyEditor13.BindingSourceIndicatorPosition = Network.Win.PropertyEditorBindingSourceIndicatorPosition.Right
         Me.NumericPropertyEditor13.DesignEditingControlsLeftOffset = 88
         Me.NumericPropertyEditor13.EditingControlWidth = 85
         Me.NumericPropertyEditor13.EditionBackColor = System.Drawing.Color.Empty
@@ -343,14 +343,14 @@ Partial Class IPSmartVueSceneConfigurator
         Me.NumericPropertyEditor13.PropertyName = "Set value:"
         Me.NumericPropertyEditor13.Size = New System.Drawing.Size(266, 25)
         Me.NumericPropertyEditor13.TabIndex = 72
-        Me.NumericPropertyEditor13.UnitsDisplayMode = Network.Win.UnitsDisplayMode.None
+        Me.NumericPropertyEditor13.UnitsDisplayMode = Network.Win.UnitsDisplayMode.ShortName
         '
         'epeChangeRegisterValueRegisters
         '
         Me.epeChangeRegisterValueRegisters.AutoResizePropertyNameInContainer = True
         Me.epeChangeRegisterValueRegisters.AutoSizeEditingControl = False
         Me.epeChangeRegisterValueRegisters.AutoSizePropertyName = False
-        Me.epeChangeRegisterValueRegisters.BindingSourceIndicatorPosition = Network.Win.PropertyEditorBindingSourceIndicatorPosition.Label
+        Me.epeChangeRegisterValueRegisters.BindingSourceIndicatorPosition = Network.Win.PropertyEditorBindingSourceIndicatorPosition.Right
         Me.epeChangeRegisterValueRegisters.DesignEditingControlsLeftOffset = 88
         Me.epeChangeRegisterValueRegisters.EditingControlWidth = 175
         Me.epeChangeRegisterValueRegisters.EditionBackColor = System.Drawing.Color.Empty
@@ -374,7 +374,7 @@ Partial Class IPSmartVueSceneConfigurator
         'BooleanPropertyEditor9
         '
         Me.BooleanPropertyEditor9.AutoResizePropertyNameInContainer = True
-        Me.BooleanPropertyEditor9.BindingSourceIndicatorPosition = Network.Win.PropertyEditorBindingSourceIndicatorPosition.Label
+        Me.BooleanPropertyEditor9.BindingSourceIndicatorPosition = Network.Win.PropertyEditorBindingSourceIndicatorPosition.Right
         Me.BooleanPropertyEditor9.BitMask = CType(0, Long)
         Me.BooleanPropertyEditor9.EditionBackColor = System.Drawing.Color.Empty
         Me.BooleanPropertyEditor9.EditionForeColor = System.Drawing.Color.Empty
@@ -390,7 +390,7 @@ Partial Class IPSmartVueSceneConfigurator
         Me.epeChangeRegisterConditions.AutoResizePropertyNameInContainer = True
         Me.epeChangeRegisterConditions.AutoSizeEditingControl = False
         Me.epeChangeRegisterConditions.AutoSizePropertyName = False
-        Me.epeChangeRegisterConditions.BindingSourceIndicatorPosition = Network.Win.PropertyEditorBindingSourceIndicatorPosition.Label
+        Me.epeChangeRegisterConditions.BindingSourceIndicatorPosition = Network.Win.PropertyEditorBindingSourceIndicatorPosition.Right
         Me.epeChangeRegisterConditions.DesignEditingControlsLeftOffset = 88
         Me.epeChangeRegisterConditions.EditingControlWidth = 175
         Me.epeChangeRegisterConditions.EditionBackColor = System.Drawing.Color.Empty
@@ -424,7 +424,7 @@ Partial Class IPSmartVueSceneConfigurator
         'BooleanPropertyEditor3
         '
         Me.BooleanPropertyEditor3.AutoResizePropertyNameInContainer = True
-        Me.BooleanPropertyEditor3.BindingSourceIndicatorPosition = Network.Win.PropertyEditorBindingSourceIndicatorPosition.Label
+        Me.BooleanPropertyEditor3.BindingSourceIndicatorPosition = Network.Win.PropertyEditorBindingSourceIndicatorPosition.Right
         Me.BooleanPropertyEditor3.BitMask = CType(0, Long)
         Me.BooleanPropertyEditor3.EditionBackColor = System.Drawing.Color.Empty
         Me.BooleanPropertyEditor3.EditionForeColor = System.Drawing.Color.Empty
@@ -440,7 +440,7 @@ Partial Class IPSmartVueSceneConfigurator
         Me.epeHardwareInfoConditions.AutoResizePropertyNameInContainer = True
         Me.epeHardwareInfoConditions.AutoSizeEditingControl = False
         Me.epeHardwareInfoConditions.AutoSizePropertyName = False
-        Me.epeHardwareInfoConditions.BindingSourceIndicatorPosition = Network.Win.PropertyEditorBindingSourceIndicatorPosition.Label
+        Me.epeHardwareInfoConditions.BindingSourceIndicatorPosition = Network.Win.PropertyEditorBindingSourceIndicatorPosition.Right
         Me.epeHardwareInfoConditions.DesignEditingControlsLeftOffset = 88
         Me.epeHardwareInfoConditions.EditingControlWidth = 175
         Me.epeHardwareInfoConditions.EditionBackColor = System.Drawing.Color.Empty
@@ -456,7 +456,7 @@ Partial Class IPSmartVueSceneConfigurator
         '
         Me.EnumPropertyEditor6.AutoResizePropertyNameInContainer = True
         Me.EnumPropertyEditor6.AutoSizePropertyName = False
-        Me.EnumPropertyEditor6.BindingSourceIndicatorPosition = Network.Win.PropertyEditorBindingSourceIndicatorPosition.Label
+        Me.EnumPropertyEditor6.BindingSourceIndicatorPosition = Network.Win.PropertyEditorBindingSourceIndicatorPosition.Right
         TimeoutEnumItem29.AssociatedImage = Nothing
         TimeoutEnumItem29.CustomName = "No Timeout"
         TimeoutEnumItem29.MemberName = "No Timeout"
@@ -638,9 +638,9 @@ Partial Class IPSmartVueSceneConfigurator
         Me.tpeStringAvailability.AllowEmptyString = True
         Me.tpeStringAvailability.AutoResizePropertyNameInContainer = True
         Me.tpeStringAvailability.AutoSizePropertyName = False
-        Me.tpeStringAvailability.BindingSourceIndicatorPosition = Network.Win.PropertyEditorBindingSourceIndicatorPosition.Label
+        Me.tpeStringAvailability.BindingSourceIndicatorPosition = Network.Win.PropertyEditorBindingSourceIndicatorPosition.Right
         Me.tpeStringAvailability.DesignEditingControlsLeftOffset = 88
-        Me.tpeStringAvailability.DisplayMode = Network.Win.PropertyEditorDisplayMode.ReadOnlyTextBox
+        Me.tpeStringAvailability.DisplayMode = Network.Win.PropertyEditorDisplayMode.Standard
         Me.tpeStringAvailability.EditingControlWidth = 148
         Me.tpeStringAvailability.EditionBackColor = System.Drawing.Color.Empty
         Me.tpeStringAvailability.EditionForeColor = System.Drawing.Color.Empty
@@ -664,7 +664,7 @@ Partial Class IPSmartVueSceneConfigurator
         'BooleanPropertyEditor15
         '
         Me.BooleanPropertyEditor15.AutoResizePropertyNameInContainer = True
-        Me.BooleanPropertyEditor15.BindingSourceIndicatorPosition = Network.Win.PropertyEditorBindingSourceIndicatorPosition.Label
+        Me.BooleanPropertyEditor15.BindingSourceIndicatorPosition = Network.Win.PropertyEditorBindingSourceIndicatorPosition.Right
         Me.BooleanPropertyEditor15.BitMask = CType(0, Long)
         Me.BooleanPropertyEditor15.EditionBackColor = System.Drawing.Color.Empty
         Me.BooleanPropertyEditor15.EditionForeColor = System.Drawing.Color.Empty
@@ -680,7 +680,7 @@ Partial Class IPSmartVueSceneConfigurator
         Me.tpeStringEnumValue.AllowEmptyString = True
         Me.tpeStringEnumValue.AutoResizePropertyNameInContainer = True
         Me.tpeStringEnumValue.AutoSizePropertyName = False
-        Me.tpeStringEnumValue.BindingSourceIndicatorPosition = Network.Win.PropertyEditorBindingSourceIndicatorPosition.Label
+        Me.tpeStringEnumValue.BindingSourceIndicatorPosition = Network.Win.PropertyEditorBindingSourceIndicatorPosition.Right
         Me.tpeStringEnumValue.CharacterCasing = System.Windows.Forms.CharacterCasing.Upper
         Me.tpeStringEnumValue.DesignEditingControlsLeftOffset = 88
         Me.tpeStringEnumValue.EditingControlWidth = 175
@@ -706,7 +706,7 @@ Partial Class IPSmartVueSceneConfigurator
         'BooleanPropertyEditor5
         '
         Me.BooleanPropertyEditor5.AutoResizePropertyNameInContainer = True
-        Me.BooleanPropertyEditor5.BindingSourceIndicatorPosition = Network.Win.PropertyEditorBindingSourceIndicatorPosition.Label
+        Me.BooleanPropertyEditor5.BindingSourceIndicatorPosition = Network.Win.PropertyEditorBindingSourceIndicatorPosition.Right
         Me.BooleanPropertyEditor5.BitMask = CType(0, Long)
         Me.BooleanPropertyEditor5.EditionBackColor = System.Drawing.Color.Empty
         Me.BooleanPropertyEditor5.EditionForeColor = System.Drawing.Color.Empty
@@ -722,7 +722,7 @@ Partial Class IPSmartVueSceneConfigurator
         Me.epeStringEnumConditions.AutoResizePropertyNameInContainer = True
         Me.epeStringEnumConditions.AutoSizeEditingControl = False
         Me.epeStringEnumConditions.AutoSizePropertyName = False
-        Me.epeStringEnumConditions.BindingSourceIndicatorPosition = Network.Win.PropertyEditorBindingSourceIndicatorPosition.Label
+        Me.epeStringEnumConditions.BindingSourceIndicatorPosition = Network.Win.PropertyEditorBindingSourceIndicatorPosition.Right
         Me.epeStringEnumConditions.DesignEditingControlsLeftOffset = 88
         Me.epeStringEnumConditions.EditingControlWidth = 175
         Me.epeStringEnumConditions.EditionBackColor = System.Drawing.Color.Empty
@@ -738,7 +738,7 @@ Partial Class IPSmartVueSceneConfigurator
         '
         Me.EnumPropertyEditor7.AutoResizePropertyNameInContainer = True
         Me.EnumPropertyEditor7.AutoSizePropertyName = False
-        Me.EnumPropertyEditor7.BindingSourceIndicatorPosition = Network.Win.PropertyEditorBindingSourceIndicatorPosition.Label
+        Me.EnumPropertyEditor7.BindingSourceIndicatorPosition = Network.Win.PropertyEditorBindingSourceIndicatorPosition.Right
         TimeoutEnumItem56.AssociatedImage = Nothing
         TimeoutEnumItem56.CustomName = "No Timeout"
         TimeoutEnumItem56.MemberName = "No Timeout"
@@ -898,7 +898,7 @@ Partial Class IPSmartVueSceneConfigurator
         'BooleanPropertyEditor2
         '
         Me.BooleanPropertyEditor2.AutoResizePropertyNameInContainer = True
-        Me.BooleanPropertyEditor2.BindingSourceIndicatorPosition = Network.Win.PropertyEditorBindingSourceIndicatorPosition.Label
+        Me.BooleanPropertyEditor2.BindingSourceIndicatorPosition = Network.Win.PropertyEditorBindingSourceIndicatorPosition.Right
         Me.BooleanPropertyEditor2.BitMask = CType(0, Long)
         Me.BooleanPropertyEditor2.EditionBackColor = System.Drawing.Color.Empty
         Me.BooleanPropertyEditor2.EditionForeColor = System.Drawing.Color.Empty
@@ -921,7 +921,7 @@ Partial Class IPSmartVueSceneConfigurator
         'BooleanPropertyEditor1
         '
         Me.BooleanPropertyEditor1.AutoResizePropertyNameInContainer = True
-        Me.BooleanPropertyEditor1.BindingSourceIndicatorPosition = Network.Win.PropertyEditorBindingSourceIndicatorPosition.Label
+        Me.BooleanPropertyEditor1.BindingSourceIndicatorPosition = Network.Win.PropertyEditorBindingSourceIndicatorPosition.Right
         Me.BooleanPropertyEditor1.BitMask = CType(0, Long)
         Me.BooleanPropertyEditor1.EditionBackColor = System.Drawing.Color.Empty
         Me.BooleanPropertyEditor1.EditionForeColor = System.Drawing.Color.Empty

@@ -69,7 +69,7 @@ Partial Public Class IPSmartVueSceneConfigurator
         Me.epeSelectStringRegisters.AutoResizePropertyNameInContainer = True
         Me.epeSelectStringRegisters.AutoSizeEditingControl = False
         Me.epeSelectStringRegisters.AutoSizePropertyName = False
-        Me.epeSelectStringRegisters.BindingSourceIndicatorPosition = Network.Win.PropertyEditorBindingSourceIndicatorPosition.ASTERISKS_ONLY
+        Me.epeSelectStringRegisters.BindingSourceIndicatorPosition = Network.Win.PropertyEditorBindingSourceIndicatorPosition.Left
         Me.epeSelectStringRegisters.DesignEditingControlsLeftOffset = 88
         Me.epeSelectStringRegisters.EditingControlWidth = 175
         Me.epeSelectStringRegisters.EditionBackColor = System.Drawing.Color.Empty
@@ -134,9 +134,9 @@ Partial Public Class IPSmartVueSceneConfigurator
         Me.tpeValueAvailability.AllowEmptyString = True
         Me.tpeValueAvailability.AutoResizePropertyNameInContainer = True
         Me.tpeValueAvailability.AutoSizePropertyName = False
-        Me.tpeValueAvailability.BindingSourceIndicatorPosition = Network.Win.PropertyEditorBindingSourceIndicatorPosition.ASTERISKS_ONLY
+        Me.tpeValueAvailability.BindingSourceIndicatorPosition = Network.Win.PropertyEditorBindingSourceIndicatorPosition.Left
         Me.tpeValueAvailability.DesignEditingControlsLeftOffset = 88
-        Me.tpeValueAvailability.DisplayMode = Network.Win.PropertyEditorDisplayMode.EMBEDDED
+        Me.tpeValueAvailability.DisplayMode = Network.Win.PropertyEditorDisplayMode.Standard
         Me.tpeValueAvailability.EditingControlWidth = 148
         Me.tpeValueAvailability.EditionBackColor = System.Drawing.Color.Empty
         Me.tpeValueAvailability.EditionForeColor = System.Drawing.Color.Empty
@@ -152,7 +152,7 @@ Partial Public Class IPSmartVueSceneConfigurator
         '
         Me.EnumPropertyEditor8.AutoResizePropertyNameInContainer = True
         Me.EnumPropertyEditor8.AutoSizePropertyName = False
-        Me.EnumPropertyEditor8.BindingSourceIndicatorPosition = Network.Win.PropertyEditorBindingSourceIndicatorPosition.ASTERISKS_ONLY
+        Me.EnumPropertyEditor8.BindingSourceIndicatorPosition = Network.Win.PropertyEditorBindingSourceIndicatorPosition.Left
         CustomEnumItem1.AssociatedImage = Nothing
         CustomEnumItem1.CustomName = "No Timeout"
         CustomEnumItem1.MemberName = "No Timeout"
@@ -312,7 +312,7 @@ Partial Public Class IPSmartVueSceneConfigurator
         'BooleanPropertyEditor6
         '
         Me.BooleanPropertyEditor6.AutoResizePropertyNameInContainer = True
-        Me.BooleanPropertyEditor6.BindingSourceIndicatorPosition = Network.Win.PropertyEditorBindingSourceIndicatorPosition.ASTERISKS_ONLY
+        Me.BooleanPropertyEditor6.BindingSourceIndicatorPosition = Network.Win.PropertyEditorBindingSourceIndicatorPosition.Left
         Me.BooleanPropertyEditor6.BitMask = CType(0, Long)
         Me.BooleanPropertyEditor6.EditionBackColor = System.Drawing.Color.Empty
         Me.BooleanPropertyEditor6.EditionForeColor = System.Drawing.Color.Empty
@@ -328,7 +328,7 @@ Partial Public Class IPSmartVueSceneConfigurator
         Me.epeValueEnumConditions.AutoResizePropertyNameInContainer = True
         Me.epeValueEnumConditions.AutoSizeEditingControl = False
         Me.epeValueEnumConditions.AutoSizePropertyName = False
-        Me.epeValueEnumConditions.BindingSourceIndicatorPosition = Network.Win.PropertyEditorBindingSourceIndicatorPosition.ASTERISKS_ONLY
+        Me.epeValueEnumConditions.BindingSourceIndicatorPosition = Network.Win.PropertyEditorBindingSourceIndicatorPosition.Left
         Me.epeValueEnumConditions.DesignEditingControlsLeftOffset = 88
         Me.epeValueEnumConditions.EditingControlWidth = 175
         Me.epeValueEnumConditions.EditionBackColor = System.Drawing.Color.Empty
@@ -345,7 +345,7 @@ Partial Public Class IPSmartVueSceneConfigurator
         Me.epeValueEnumTextSection.AutoResizePropertyNameInContainer = True
         Me.epeValueEnumTextSection.AutoSizeEditingControl = False
         Me.epeValueEnumTextSection.AutoSizePropertyName = False
-        Me.epeValueEnumTextSection.BindingSourceIndicatorPosition = Network.Win.PropertyEditorBindingSourceIndicatorPosition.ASTERISKS_ONLY
+        Me.epeValueEnumTextSection.BindingSourceIndicatorPosition = Network.Win.PropertyEditorBindingSourceIndicatorPosition.Left
         Me.epeValueEnumTextSection.DesignEditingControlsLeftOffset = 88
         Me.epeValueEnumTextSection.EditingControlWidth = 175
         Me.epeValueEnumTextSection.EditionBackColor = System.Drawing.Color.Empty
@@ -369,7 +369,7 @@ Partial Public Class IPSmartVueSceneConfigurator
         'bpeEditRealTimeSelectValueEnum
         '
         Me.bpeEditRealTimeSelectValueEnum.AutoResizePropertyNameInContainer = True
-        Me.bpeEditRealTimeSelectValueEnum.BindingSourceIndicatorPosition = Network.Win.PropertyEditorBindingSourceIndicatorPosition.ASTERISKS_ONLY
+        Me.bpeEditRealTimeSelectValueEnum.BindingSourceIndicatorPosition = Network.Win.PropertyEditorBindingSourceIndicatorPosition.Left
         Me.bpeEditRealTimeSelectValueEnum.BitMask = CType(0, Long)
         Me.bpeEditRealTimeSelectValueEnum.EditionBackColor = System.Drawing.Color.Empty
         Me.bpeEditRealTimeSelectValueEnum.EditionForeColor = System.Drawing.Color.Empty
@@ -392,7 +392,7 @@ Partial Public Class IPSmartVueSceneConfigurator
         'BooleanPropertyEditor12
         '
         Me.BooleanPropertyEditor12.AutoResizePropertyNameInContainer = True
-        Me.BooleanPropertyEditor12.BindingSourceIndicatorPosition = Network.Win.PropertyEditorBindingSourceIndicatorPosition.ASTERISKS_ONLY
+        Me.BooleanPropertyEditor12.BindingSourceIndicatorPosition = Network.Win.PropertyEditorBindingSourceIndicatorPosition.Left
         Me.BooleanPropertyEditor12.BitMask = CType(0, Long)
         Me.BooleanPropertyEditor12.EditionBackColor = System.Drawing.Color.Empty
         Me.BooleanPropertyEditor12.EditionForeColor = System.Drawing.Color.Empty
@@ -415,7 +415,7 @@ Partial Public Class IPSmartVueSceneConfigurator
         'bpeBlinkTextSelectValueEnum
         '
         Me.bpeBlinkTextSelectValueEnum.AutoResizePropertyNameInContainer = True
-        Me.bpeBlinkTextSelectValueEnum.BindingSourceIndicatorPosition = Network.Win.PropertyEditorBindingSourceIndicatorPosition.ASTERISKS_ONLY
+        Me.bpeBlinkTextSelectValueEnum.BindingSourceIndicatorPosition = Network.Win.PropertyEditorBindingSourceIndicatorPosition.Left
         Me.bpeBlinkTextSelectValueEnum.BitMask = CType(0, Long)
         Me.bpeBlinkTextSelectValueEnum.EditionBackColor = System.Drawing.Color.Empty
         Me.bpeBlinkTextSelectValueEnum.EditionForeColor = System.Drawing.Color.Empty
@@ -432,7 +432,7 @@ Partial Public Class IPSmartVueSceneConfigurator
         Me.tpeSelectValueEnumText.AllowEmptyString = True
         Me.tpeSelectValueEnumText.AutoResizePropertyNameInContainer = True
         Me.tpeSelectValueEnumText.AutoSizePropertyName = False
-        Me.tpeSelectValueEnumText.BindingSourceIndicatorPosition = Network.Win.PropertyEditorBindingSourceIndicatorPosition.ASTERISKS_ONLY
+        Me.tpeSelectValueEnumText.BindingSourceIndicatorPosition = Network.Win.PropertyEditorBindingSourceIndicatorPosition.Left
         Me.tpeSelectValueEnumText.CharacterCasing = System.Windows.Forms.CharacterCasing.Upper
         Me.tpeSelectValueEnumText.DesignEditingControlsLeftOffset = 88
         Me.tpeSelectValueEnumText.EditingControlWidth = 175
@@ -451,7 +451,7 @@ Partial Public Class IPSmartVueSceneConfigurator
         Me.epeSelectValueRegisters.AutoResizePropertyNameInContainer = True
         Me.epeSelectValueRegisters.AutoSizeEditingControl = False
         Me.epeSelectValueRegisters.AutoSizePropertyName = False
-        Me.epeSelectValueRegisters.BindingSourceIndicatorPosition = Network.Win.PropertyEditorBindingSourceIndicatorPosition.ASTERISKS_ONLY
+        Me.epeSelectValueRegisters.BindingSourceIndicatorPosition = Network.Win.PropertyEditorBindingSourceIndicatorPosition.Left
         Me.epeSelectValueRegisters.DesignEditingControlsLeftOffset = 88
         Me.epeSelectValueRegisters.EditingControlWidth = 175
         Me.epeSelectValueRegisters.EditionBackColor = System.Drawing.Color.Empty
@@ -496,9 +496,9 @@ Partial Public Class IPSmartVueSceneConfigurator
         Me.tpeIconAvailability.AllowEmptyString = True
         Me.tpeIconAvailability.AutoResizePropertyNameInContainer = True
         Me.tpeIconAvailability.AutoSizePropertyName = False
-        Me.tpeIconAvailability.BindingSourceIndicatorPosition = Network.Win.PropertyEditorBindingSourceIndicatorPosition.ASTERISKS_ONLY
+        Me.tpeIconAvailability.BindingSourceIndicatorPosition = Network.Win.PropertyEditorBindingSourceIndicatorPosition.Left
         Me.tpeIconAvailability.DesignEditingControlsLeftOffset = 88
-        Me.tpeIconAvailability.DisplayMode = Network.Win.PropertyEditorDisplayMode.EMBEDDED
+        Me.tpeIconAvailability.DisplayMode = Network.Win.PropertyEditorDisplayMode.Standard
         Me.tpeIconAvailability.EditingControlWidth = 148
         Me.tpeIconAvailability.EditionBackColor = System.Drawing.Color.Empty
         Me.tpeIconAvailability.EditionForeColor = System.Drawing.Color.Empty
@@ -522,7 +522,7 @@ Partial Public Class IPSmartVueSceneConfigurator
         'BooleanPropertyEditor10
         '
         Me.BooleanPropertyEditor10.AutoResizePropertyNameInContainer = True
-        Me.BooleanPropertyEditor10.BindingSourceIndicatorPosition = Network.Win.PropertyEditorBindingSourceIndicatorPosition.ASTERISKS_ONLY
+        Me.BooleanPropertyEditor10.BindingSourceIndicatorPosition = Network.Win.PropertyEditorBindingSourceIndicatorPosition.Left
         Me.BooleanPropertyEditor10.BitMask = CType(0, Long)
         Me.BooleanPropertyEditor10.EditionBackColor = System.Drawing.Color.Empty
         Me.BooleanPropertyEditor10.EditionForeColor = System.Drawing.Color.Empty
@@ -538,7 +538,7 @@ Partial Public Class IPSmartVueSceneConfigurator
         Me.epeIconEnumConditions.AutoResizePropertyNameInContainer = True
         Me.epeIconEnumConditions.AutoSizeEditingControl = False
         Me.epeIconEnumConditions.AutoSizePropertyName = False
-        Me.epeIconEnumConditions.BindingSourceIndicatorPosition = Network.Win.PropertyEditorBindingSourceIndicatorPosition.ASTERISKS_ONLY
+        Me.epeIconEnumConditions.BindingSourceIndicatorPosition = Network.Win.PropertyEditorBindingSourceIndicatorPosition.Left
         Me.epeIconEnumConditions.DesignEditingControlsLeftOffset = 88
         Me.epeIconEnumConditions.EditingControlWidth = 175
         Me.epeIconEnumConditions.EditionBackColor = System.Drawing.Color.Empty
@@ -554,7 +554,7 @@ Partial Public Class IPSmartVueSceneConfigurator
         '
         Me.EnumPropertyEditor9.AutoResizePropertyNameInContainer = True
         Me.EnumPropertyEditor9.AutoSizePropertyName = False
-        Me.EnumPropertyEditor9.BindingSourceIndicatorPosition = Network.Win.PropertyEditorBindingSourceIndicatorPosition.ASTERISKS_ONLY
+        Me.EnumPropertyEditor9.BindingSourceIndicatorPosition = Network.Win.PropertyEditorBindingSourceIndicatorPosition.Left
         CustomEnumItem28.AssociatedImage = Nothing
         CustomEnumItem28.CustomName = "No Timeout"
         CustomEnumItem28.MemberName = "No Timeout"
@@ -707,7 +707,7 @@ Partial Public Class IPSmartVueSceneConfigurator
         Me.epeGroupEnumTextSection.AutoResizePropertyNameInContainer = True
         Me.epeGroupEnumTextSection.AutoSizeEditingControl = False
         Me.epeGroupEnumTextSection.AutoSizePropertyName = False
-        Me.epeGroupEnumTextSection.BindingSourceIndicatorPosition = Network.Win.PropertyEditorBindingSourceIndicatorPosition.ASTERISKS_ONLY
+        Me.epeGroupEnumTextSection.BindingSourceIndicatorPosition = Network.Win.PropertyEditorBindingSourceIndicatorPosition.Left
         Me.epeGroupEnumTextSection.DesignEditingControlsLeftOffset = 88
         Me.epeGroupEnumTextSection.EditingControlWidth = 175
         Me.epeGroupEnumTextSection.EditionBackColor = System.Drawing.Color.Empty
@@ -731,7 +731,7 @@ Partial Public Class IPSmartVueSceneConfigurator
         'BooleanPropertyEditor8
         '
         Me.BooleanPropertyEditor8.AutoResizePropertyNameInContainer = True
-        Me.BooleanPropertyEditor8.BindingSourceIndicatorPosition = Network.Win.PropertyEditorBindingSourceIndicatorPosition.ASTERISKS_ONLY
+        Me.BooleanPropertyEditor8.BindingSourceIndicatorPosition = Network.Win.PropertyEditorBindingSourceIndicatorPosition.Left
         Me.BooleanPropertyEditor8.BitMask = CType(0, Long)
         Me.BooleanPropertyEditor8.EditionBackColor = System.Drawing.Color.Empty
         Me.BooleanPropertyEditor8.EditionForeColor = System.Drawing.Color.Empty
@@ -754,7 +754,7 @@ Partial Public Class IPSmartVueSceneConfigurator
         'BooleanPropertyEditor7
         '
         Me.BooleanPropertyEditor7.AutoResizePropertyNameInContainer = True
-        Me.BooleanPropertyEditor7.BindingSourceIndicatorPosition = Network.Win.PropertyEditorBindingSourceIndicatorPosition.ASTERISKS_ONLY
+        Me.BooleanPropertyEditor7.BindingSourceIndicatorPosition = Network.Win.PropertyEditorBindingSourceIndicatorPosition.Left
         Me.BooleanPropertyEditor7.BitMask = CType(0, Long)
         Me.BooleanPropertyEditor7.EditionBackColor = System.Drawing.Color.Empty
         Me.BooleanPropertyEditor7.EditionForeColor = System.Drawing.Color.Empty
@@ -771,7 +771,7 @@ Partial Public Class IPSmartVueSceneConfigurator
         Me.tpeGroupEnumSceneText.AllowEmptyString = True
         Me.tpeGroupEnumSceneText.AutoResizePropertyNameInContainer = True
         Me.tpeGroupEnumSceneText.AutoSizePropertyName = False
-        Me.tpeGroupEnumSceneText.BindingSourceIndicatorPosition = Network.Win.PropertyEditorBindingSourceIndicatorPosition.ASTERISKS_ONLY
+        Me.tpeGroupEnumSceneText.BindingSourceIndicatorPosition = Network.Win.PropertyEditorBindingSourceIndicatorPosition.Left
         Me.tpeGroupEnumSceneText.CharacterCasing = System.Windows.Forms.CharacterCasing.Upper
         Me.tpeGroupEnumSceneText.DesignEditingControlsLeftOffset = 88
         Me.tpeGroupEnumSceneText.EditingControlWidth = 175
@@ -790,7 +790,7 @@ Partial Public Class IPSmartVueSceneConfigurator
         Me.epeSelectIconRegisters.AutoResizePropertyNameInContainer = True
         Me.epeSelectIconRegisters.AutoSizeEditingControl = False
         Me.epeSelectIconRegisters.AutoSizePropertyName = False
-        Me.epeSelectIconRegisters.BindingSourceIndicatorPosition = Network.Win.PropertyEditorBindingSourceIndicatorPosition.ASTERISKS_ONLY
+        Me.epeSelectIconRegisters.BindingSourceIndicatorPosition = Network.Win.PropertyEditorBindingSourceIndicatorPosition.Left
         Me.epeSelectIconRegisters.DesignEditingControlsLeftOffset = 88
         Me.epeSelectIconRegisters.EditingControlWidth = 175
         Me.epeSelectIconRegisters.EditionBackColor = System.Drawing.Color.Empty
@@ -848,7 +848,7 @@ Partial Public Class IPSmartVueSceneConfigurator
         Me.tpeEditDateTimeSceneText.AllowEmptyString = True
         Me.tpeEditDateTimeSceneText.AutoResizePropertyNameInContainer = True
         Me.tpeEditDateTimeSceneText.AutoSizePropertyName = False
-        Me.tpeEditDateTimeSceneText.BindingSourceIndicatorPosition = Network.Win.PropertyEditorBindingSourceIndicatorPosition.ASTERISKS_ONLY
+        Me.tpeEditDateTimeSceneText.BindingSourceIndicatorPosition = Network.Win.PropertyEditorBindingSourceIndicatorPosition.OutsideInComponent
         Me.tpeEditDateTimeSceneText.CharacterCasing = System.Windows.Forms.CharacterCasing.Upper
         Me.tpeEditDateTimeSceneText.DesignEditingControlsLeftOffset = 88
         Me.tpeEditDateTimeSceneText.EditingControlWidth = 175
@@ -874,7 +874,7 @@ Partial Public Class IPSmartVueSceneConfigurator
         'BooleanPropertyEditor18
         '
         Me.BooleanPropertyEditor18.AutoResizePropertyNameInContainer = True
-        Me.BooleanPropertyEditor18.BindingSourceIndicatorPosition = Network.Win.PropertyEditorBindingSourceIndicatorPosition.ASTERISKS_ONLY
+        Me.BooleanPropertyEditor18.BindingSourceIndicatorPosition = Network.Win.PropertyEditorBindingSourceIndicatorPosition.Left
         Me.BooleanPropertyEditor18.BitMask = CType(0, Long)
         Me.BooleanPropertyEditor18.EditionBackColor = System.Drawing.Color.Empty
         Me.BooleanPropertyEditor18.EditionForeColor = System.Drawing.Color.Empty

@@ -144,14 +144,14 @@ Partial Public Class IPSmartVueSceneConfigurator
 
             ' Scenes whose parent is a FactorySettings scene; this only hides Delete, so
             ' Rename and the other commands still follow their own cases.
-            Dim forbidNonFactoryRegisterOperation = TypeOf utwMenu.SelectedNodes(0).Tag Is SmartVueScene AndAlso CType(utwMenu.SelectedNodes(0).Tag, SmartVueScene).ParentScene IsNot Nothing AndAlso CType(utwMenu.SelectedNodes(0).Tag, SmartVueScene).ParentScene.SceneType = SmartVueSceneType.FactorySettings
+            Dim forbidNonFactoryRegisterOperation = TypeOf utwMenu.SelectedNodes(0).Tag Is SmartVueScene AndAlso CType(utwMenu.SelectedNodes(0).Tag, SmartVueScene).ParentScene IsNot Nothing AndAlso CType(utwMenu.SelectedNodes(0).Tag, SmartVueScene).ParentScene.SceneType = SmartVueSceneType.Program
             'Cas1
-            group1 = Not isNotMultipleSelection AndAlso TypeOf utwMenu.SelectedNodes(0).Tag Is SmartVueScene AndAlso (CType(utwMenu.SelectedNodes(0).Tag, SmartVueScene).ParentScene Is Nothing OrElse CType(utwMenu.SelectedNodes(0).Tag, SmartVueScene).SceneType = SmartVueSceneType.Scene)
+            group1 = Not isNotMultipleSelection AndAlso TypeOf utwMenu.SelectedNodes(0).Tag Is SmartVueScene AndAlso (CType(utwMenu.SelectedNodes(0).Tag, SmartVueScene).ParentScene Is Nothing OrElse CType(utwMenu.SelectedNodes(0).Tag, SmartVueScene).SceneType = SmartVueSceneType.Screen)
             'Cas2
-            group2 = group1 AndAlso CType(utwMenu.SelectedNodes(0).Tag, SmartVueScene).Section = SmartVueSceneSection.Menu
+            group2 = group1 AndAlso CType(utwMenu.SelectedNodes(0).Tag, SmartVueScene).Section = SmartVueSceneSection.MenuScenes
 
-            Dim case3 As Boolean = group1 AndAlso CType(utwMenu.SelectedNodes(0).Tag, SmartVueScene).Section = SmartVueSceneSection.SubnetId
-            Dim case4 As Boolean = group1 AndAlso CType(utwMenu.SelectedNodes(0).Tag, SmartVueScene).Section <> SmartVueSceneSection.None
+            Dim case3 As Boolean = group1 AndAlso CType(utwMenu.SelectedNodes(0).Tag, SmartVueScene).Section = SmartVueSceneSection.Custom
+            Dim case4 As Boolean = group1 AndAlso CType(utwMenu.SelectedNodes(0).Tag, SmartVueScene).Section <> SmartVueSceneSection.Undefined
 
 
             Dim case5 As Boolean = Not isNotMultipleSelection AndAlso (utwMenu.SelectedNodes(0).Key = "Enumerations")
@@ -166,7 +166,7 @@ Partial Public Class IPSmartVueSceneConfigurator
 
             ' Not limited to a single selection, but it is only used together with group1,
             ' which is.
-            Dim isMainScene = TypeOf utwMenu.SelectedNodes(0).Tag Is SmartVueScene AndAlso CType(utwMenu.SelectedNodes(0).Tag, SmartVueScene).Section = SmartVueSceneSection.MainScene
+            Dim isMainScene = TypeOf utwMenu.SelectedNodes(0).Tag Is SmartVueScene AndAlso CType(utwMenu.SelectedNodes(0).Tag, SmartVueScene).Section = SmartVueSceneSection.MainRollingScenes
 
             'Cas1
             Me.utmMain.Tools("AddCustomScene").SharedProps.Visible = group1

@@ -78,9 +78,9 @@ Partial Class IPSmartVueSceneConfigurator
         Me.epeEditDateTimeRegisters.AutoResizePropertyNameInContainer = True
         Me.epeEditDateTimeRegisters.AutoSizeEditingControl = False
         Me.epeEditDateTimeRegisters.AutoSizePropertyName = False
-        Me.epeEditDateTimeRegisters.BindingSourceIndicatorPosition = Network.Win.PropertyEditorBindingSourceIndicatorPosition.Top
+        Me.epeEditDateTimeRegisters.BindingSourceIndicatorPosition = Network.Win.PropertyEditorBindingSourceIndicatorPosition.OutsideInComponent
         Me.epeEditDateTimeRegisters.DesignEditingControlsLeftOffset = 88
-        Me.epeEditDateTimeRegisters.DisplayMode = Network.Win.PropertyEditorDisplayMode.Stacked
+        Me.epeEditDateTimeRegisters.DisplayMode = Network.Win.PropertyEditorDisplayMode.Standard
         Me.epeEditDateTimeRegisters.EditingControlWidth = 175
         Me.epeEditDateTimeRegisters.EditionBackColor = System.Drawing.Color.Empty
         Me.epeEditDateTimeRegisters.EditionForeColor = System.Drawing.Color.Empty
@@ -93,7 +93,7 @@ Partial Class IPSmartVueSceneConfigurator
         Me.epeEditDateTimeFormats.AutoResizePropertyNameInContainer = True
         Me.epeEditDateTimeFormats.AutoSizeEditingControl = False
         Me.epeEditDateTimeFormats.AutoSizePropertyName = False
-        Me.epeEditDateTimeFormats.BindingSourceIndicatorPosition = Network.Win.PropertyEditorBindingSourceIndicatorPosition.Top
+        Me.epeEditDateTimeFormats.BindingSourceIndicatorPosition = Network.Win.PropertyEditorBindingSourceIndicatorPosition.OutsideInComponent
         Me.epeEditDateTimeFormats.DesignEditingControlsLeftOffset = 88
         Me.epeEditDateTimeFormats.EditingControlWidth = 175
         Me.epeEditDateTimeFormats.EditionBackColor = System.Drawing.Color.Empty
@@ -106,7 +106,7 @@ Partial Class IPSmartVueSceneConfigurator
         Me.epeEditDateTimeFormats.TabIndex = 113
         Me.EnumPropertyEditor13.AutoResizePropertyNameInContainer = True
         Me.EnumPropertyEditor13.AutoSizePropertyName = False
-        Me.EnumPropertyEditor13.BindingSourceIndicatorPosition = Network.Win.PropertyEditorBindingSourceIndicatorPosition.Top
+        Me.EnumPropertyEditor13.BindingSourceIndicatorPosition = Network.Win.PropertyEditorBindingSourceIndicatorPosition.Left
         EnumerationItem95.AssociatedImage = Nothing
         EnumerationItem95.CustomName = "No Timeout"
         EnumerationItem95.MemberName = "No Timeout"
@@ -254,7 +254,7 @@ Partial Class IPSmartVueSceneConfigurator
         Me.EnumPropertyEditor13.Size = New System.Drawing.Size(229, 25)
         Me.EnumPropertyEditor13.TabIndex = 112
         Me.BooleanPropertyEditor17.AutoResizePropertyNameInContainer = True
-        Me.BooleanPropertyEditor17.BindingSourceIndicatorPosition = Network.Win.PropertyEditorBindingSourceIndicatorPosition.Top
+        Me.BooleanPropertyEditor17.BindingSourceIndicatorPosition = Network.Win.PropertyEditorBindingSourceIndicatorPosition.OutsideInComponent
         Me.BooleanPropertyEditor17.BitMask = CType(0, Long)
         Me.BooleanPropertyEditor17.EditionBackColor = System.Drawing.Color.Empty
         Me.BooleanPropertyEditor17.EditionForeColor = System.Drawing.Color.Empty
@@ -273,7 +273,7 @@ Partial Class IPSmartVueSceneConfigurator
         Me.epeEditDateTimeConditions.AutoResizePropertyNameInContainer = True
         Me.epeEditDateTimeConditions.AutoSizeEditingControl = False
         Me.epeEditDateTimeConditions.AutoSizePropertyName = False
-        Me.epeEditDateTimeConditions.BindingSourceIndicatorPosition = Network.Win.PropertyEditorBindingSourceIndicatorPosition.Top
+        Me.epeEditDateTimeConditions.BindingSourceIndicatorPosition = Network.Win.PropertyEditorBindingSourceIndicatorPosition.OutsideInComponent
         Me.epeEditDateTimeConditions.DesignEditingControlsLeftOffset = 88
         Me.epeEditDateTimeConditions.EditingControlWidth = 175
         Me.epeEditDateTimeConditions.EditionBackColor = System.Drawing.Color.Empty
@@ -287,7 +287,7 @@ Partial Class IPSmartVueSceneConfigurator
         Me.epeEditDateTimeTextSection.AutoResizePropertyNameInContainer = True
         Me.epeEditDateTimeTextSection.AutoSizeEditingControl = False
         Me.epeEditDateTimeTextSection.AutoSizePropertyName = False
-        Me.epeEditDateTimeTextSection.BindingSourceIndicatorPosition = Network.Win.PropertyEditorBindingSourceIndicatorPosition.Top
+        Me.epeEditDateTimeTextSection.BindingSourceIndicatorPosition = Network.Win.PropertyEditorBindingSourceIndicatorPosition.OutsideInComponent
         Me.epeEditDateTimeTextSection.DesignEditingControlsLeftOffset = 88
         Me.epeEditDateTimeTextSection.EditingControlWidth = 175
         Me.epeEditDateTimeTextSection.EditionBackColor = System.Drawing.Color.Empty
@@ -305,7 +305,7 @@ Partial Class IPSmartVueSceneConfigurator
         Me.Label19.TabIndex = 107
         Me.Label19.Text = "Blink text section"
         Me.BooleanPropertyEditor16.AutoResizePropertyNameInContainer = True
-        Me.BooleanPropertyEditor16.BindingSourceIndicatorPosition = Network.Win.PropertyEditorBindingSourceIndicatorPosition.Top
+        Me.BooleanPropertyEditor16.BindingSourceIndicatorPosition = Network.Win.PropertyEditorBindingSourceIndicatorPosition.OutsideInComponent
         Me.BooleanPropertyEditor16.BitMask = CType(0, Long)
         Me.BooleanPropertyEditor16.EditionBackColor = System.Drawing.Color.Empty
         Me.BooleanPropertyEditor16.EditionForeColor = System.Drawing.Color.Empty
@@ -430,7 +430,7 @@ Partial Class IPSmartVueSceneConfigurator
         'BooleanPropertyEditor14
         '
         Me.BooleanPropertyEditor14.AutoResizePropertyNameInContainer = True
-        Me.BooleanPropertyEditor14.BindingSourceIndicatorPosition = Network.Win.PropertyEditorBindingSourceIndicatorPosition.Top
+        Me.BooleanPropertyEditor14.BindingSourceIndicatorPosition = Network.Win.PropertyEditorBindingSourceIndicatorPosition.OutsideInComponent
         Me.BooleanPropertyEditor14.BitMask = CType(0, Long)
         Me.BooleanPropertyEditor14.EditionBackColor = System.Drawing.Color.Empty
         Me.BooleanPropertyEditor14.EditionForeColor = System.Drawing.Color.Empty
@@ -446,7 +446,7 @@ Partial Class IPSmartVueSceneConfigurator
         Me.epeMenuSceneCondition.AutoResizePropertyNameInContainer = True
         Me.epeMenuSceneCondition.AutoSizeEditingControl = False
         Me.epeMenuSceneCondition.AutoSizePropertyName = False
-        Me.epeMenuSceneCondition.BindingSourceIndicatorPosition = Network.Win.PropertyEditorBindingSourceIndicatorPosition.Top
+        Me.epeMenuSceneCondition.BindingSourceIndicatorPosition = Network.Win.PropertyEditorBindingSourceIndicatorPosition.OutsideInComponent
         Me.epeMenuSceneCondition.DesignEditingControlsLeftOffset = 88
         Me.epeMenuSceneCondition.EditingControlWidth = 175
         Me.epeMenuSceneCondition.EditionBackColor = System.Drawing.Color.Empty
@@ -462,7 +462,7 @@ Partial Class IPSmartVueSceneConfigurator
         '
         Me.EnumPropertyEditor10.AutoResizePropertyNameInContainer = True
         Me.EnumPropertyEditor10.AutoSizePropertyName = False
-        Me.EnumPropertyEditor10.BindingSourceIndicatorPosition = Network.Win.PropertyEditorBindingSourceIndicatorPosition.Top
+        Me.EnumPropertyEditor10.BindingSourceIndicatorPosition = Network.Win.PropertyEditorBindingSourceIndicatorPosition.OutsideInComponent
         EnumerationItem122.AssociatedImage = Nothing
         EnumerationItem122.CustomName = "No Timeout"
         EnumerationItem122.MemberName = "No Timeout"
@@ -615,7 +615,7 @@ Partial Class IPSmartVueSceneConfigurator
         Me.tpeSceneMenuText.AllowEmptyString = True
         Me.tpeSceneMenuText.AutoResizePropertyNameInContainer = True
         Me.tpeSceneMenuText.AutoSizePropertyName = False
-        Me.tpeSceneMenuText.BindingSourceIndicatorPosition = Network.Win.PropertyEditorBindingSourceIndicatorPosition.Top
+        Me.tpeSceneMenuText.BindingSourceIndicatorPosition = Network.Win.PropertyEditorBindingSourceIndicatorPosition.OutsideInComponent
         Me.tpeSceneMenuText.CharacterCasing = System.Windows.Forms.CharacterCasing.Upper
         Me.tpeSceneMenuText.DesignEditingControlsLeftOffset = 88
         Me.tpeSceneMenuText.EditingControlWidth = 175
@@ -654,7 +654,7 @@ Partial Class IPSmartVueSceneConfigurator
         'npeValueRegisterWritePriority
         '
         Me.npeValueRegisterWritePriority.AutoResizePropertyNameInContainer = True
-        Me.npeValueRegisterWritePriority.BindingSourceIndicatorPosition = Network.Win.PropertyEditorBindingSourceIndicatorPosition.Top
+        Me.npeValueRegisterWritePriority.BindingSourceIndicatorPosition = Network.Win.PropertyEditorBindingSourceIndicatorPosition.OutsideInComponent
         Me.npeValueRegisterWritePriority.EditingControlWidth = 60
         Me.npeValueRegisterWritePriority.EditionBackColor = System.Drawing.Color.Empty
         Me.npeValueRegisterWritePriority.EditionForeColor = System.Drawing.Color.Empty
@@ -668,13 +668,13 @@ Partial Class IPSmartVueSceneConfigurator
         Me.npeValueRegisterWritePriority.PropertyName = "Write priority:"
         Me.npeValueRegisterWritePriority.Size = New System.Drawing.Size(280, 25)
         Me.npeValueRegisterWritePriority.TabIndex = 53
-        Me.npeValueRegisterWritePriority.UnitsDisplayMode = Network.Win.UnitsDisplayMode.Stacked
+        Me.npeValueRegisterWritePriority.UnitsDisplayMode = Network.Win.UnitsDisplayMode.FullName
         '
         'epeValueRegisterBacnetObj
         '
         Me.epeValueRegisterBacnetObj.AutoResizePropertyNameInContainer = True
         Me.epeValueRegisterBacnetObj.AutoSizeEditingControl = False
-        Me.epeValueRegisterBacnetObj.BindingSourceIndicatorPosition = Network.Win.PropertyEditorBindingSourceIndicatorPosition.Top
+        Me.epeValueRegisterBacnetObj.BindingSourceIndicatorPosition = Network.Win.PropertyEditorBindingSourceIndicatorPosition.OutsideInComponent
         Me.epeValueRegisterBacnetObj.EditingControlWidth = 200
         Me.epeValueRegisterBacnetObj.EditionBackColor = System.Drawing.Color.Empty
         Me.epeValueRegisterBacnetObj.EditionForeColor = System.Drawing.Color.Empty
@@ -690,7 +690,7 @@ Partial Class IPSmartVueSceneConfigurator
         '
         Me.epeUnit.AutoResizePropertyNameInContainer = True
         Me.epeUnit.AutoSizeEditingControl = False
-        Me.epeUnit.BindingSourceIndicatorPosition = Network.Win.PropertyEditorBindingSourceIndicatorPosition.Top
+        Me.epeUnit.BindingSourceIndicatorPosition = Network.Win.PropertyEditorBindingSourceIndicatorPosition.OutsideInComponent
         Me.epeUnit.EditingControlWidth = 200
         Me.epeUnit.EditionBackColor = System.Drawing.Color.Empty
         Me.epeUnit.EditionForeColor = System.Drawing.Color.Empty
@@ -704,7 +704,7 @@ Partial Class IPSmartVueSceneConfigurator
         'npeDefault
         '
         Me.npeDefault.AutoResizePropertyNameInContainer = True
-        Me.npeDefault.BindingSourceIndicatorPosition = Network.Win.PropertyEditorBindingSourceIndicatorPosition.Top
+        Me.npeDefault.BindingSourceIndicatorPosition = Network.Win.PropertyEditorBindingSourceIndicatorPosition.OutsideInComponent
         Me.npeDefault.EditingControlWidth = 60
         Me.npeDefault.EditionBackColor = System.Drawing.Color.Empty
         Me.npeDefault.EditionForeColor = System.Drawing.Color.Empty
@@ -717,7 +717,7 @@ Partial Class IPSmartVueSceneConfigurator
         Me.npeDefault.RangeVisible = False
         Me.npeDefault.Size = New System.Drawing.Size(280, 25)
         Me.npeDefault.TabIndex = 49
-        Me.npeDefault.UnitsDisplayMode = Network.Win.UnitsDisplayMode.Stacked
+        Me.npeDefault.UnitsDisplayMode = Network.Win.UnitsDisplayMode.FullName
         '
         'utabEnumerations
         '
@@ -742,7 +742,7 @@ Partial Class IPSmartVueSceneConfigurator
         'npeStartBase
         '
         Me.npeStartBase.AutoResizePropertyNameInContainer = True
-        Me.npeStartBase.BindingSourceIndicatorPosition = Network.Win.PropertyEditorBindingSourceIndicatorPosition.Top
+        Me.npeStartBase.BindingSourceIndicatorPosition = Network.Win.PropertyEditorBindingSourceIndicatorPosition.OutsideInComponent
         Me.npeStartBase.EditingControlWidth = 60
         Me.npeStartBase.EditionBackColor = System.Drawing.Color.Empty
         Me.npeStartBase.EditionForeColor = System.Drawing.Color.Empty
@@ -755,7 +755,7 @@ Partial Class IPSmartVueSceneConfigurator
         Me.npeStartBase.PropertyName = "Start value:"
         Me.npeStartBase.Size = New System.Drawing.Size(280, 25)
         Me.npeStartBase.TabIndex = 54
-        Me.npeStartBase.UnitsDisplayMode = Network.Win.UnitsDisplayMode.Stacked
+        Me.npeStartBase.UnitsDisplayMode = Network.Win.UnitsDisplayMode.FullName
         '
         'dgvEnumMembers
         '

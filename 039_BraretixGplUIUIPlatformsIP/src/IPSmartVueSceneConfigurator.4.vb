@@ -31,46 +31,46 @@ Partial Public Class IPSmartVueSceneConfigurator
     Private Sub utmMain_ToolClick(ByVal sender As System.Object, ByVal e As Infragistics.Win.UltraWinToolbars.ToolClickEventArgs) Handles utmMain.ToolClick
         Select Case e.Tool.Key
             Case "NormalDisplay"
-                AddNewScene(SmartVueSceneType.Value, SmartVueSceneFunction.Normal)
+                AddNewScene(SmartVueSceneType.NormalScene, SmartVueSceneFunction.NormalDisplay)
             Case "EditValue"
-                AddNewScene(SmartVueSceneType.Value, SmartVueSceneFunction.Edit)
+                AddNewScene(SmartVueSceneType.NormalScene, SmartVueSceneFunction.EditWithUpAndDown)
             Case "DisplayEditValue"
-                AddNewScene(SmartVueSceneType.Value, SmartVueSceneFunction.DisplayEdit)
+                AddNewScene(SmartVueSceneType.NormalScene, SmartVueSceneFunction.DisplayEditWithUpAndDown)
             Case "ChangeRegister"
-                AddNewScene(SmartVueSceneType.Value, SmartVueSceneFunction.Write)
+                AddNewScene(SmartVueSceneType.NormalScene, SmartVueSceneFunction.ChangeRegister)
             Case "SelectStringEnumeration"
-                AddNewScene(SmartVueSceneType.Value, SmartVueSceneFunction.SelectString)
+                AddNewScene(SmartVueSceneType.NormalScene, SmartVueSceneFunction.SelectStringEnumeration)
             Case "SelectValueEnumeration"
-                AddNewScene(SmartVueSceneType.Value, SmartVueSceneFunction.SelectImage)
+                AddNewScene(SmartVueSceneType.NormalScene, SmartVueSceneFunction.SelectValueEnumeration)
             Case "SelectGroupEnumeration"
-                AddNewScene(SmartVueSceneType.Value, SmartVueSceneFunction.SelectGroup)
+                AddNewScene(SmartVueSceneType.NormalScene, SmartVueSceneFunction.SelectGroupEnumeration)
             Case "PasswordValidation"
-                AddNewScene(SmartVueSceneType.Alphanumeric, SmartVueSceneFunction.Password)
+                AddNewScene(SmartVueSceneType.PasswordValidation, SmartVueSceneFunction.PasswordValidation)
             Case "Exit"
-                AddNewScene(SmartVueSceneType.Exit, SmartVueSceneFunction.Normal)
+                AddNewScene(SmartVueSceneType.ExitScene, SmartVueSceneFunction.NormalDisplay)
             Case "DisplaySpaceTemp"
-                AddNewScene(SmartVueSceneType.Temperature, SmartVueSceneFunction.Normal)
+                AddNewScene(SmartVueSceneType.DisplaySpaceTemperature, SmartVueSceneFunction.NormalDisplay)
             Case "DisplayRelativeHumidity"
-                AddNewScene(SmartVueSceneType.Humidity, SmartVueSceneFunction.Normal)
+                AddNewScene(SmartVueSceneType.DisplayRelativeHumidity, SmartVueSceneFunction.NormalDisplay)
             Case "DisplayCO2"
-                AddNewScene(SmartVueSceneType.AirQuality, SmartVueSceneFunction.Normal)
+                AddNewScene(SmartVueSceneType.DisplayCO2, SmartVueSceneFunction.NormalDisplay)
             Case "HardwareInfo"
-                AddNewScene(SmartVueSceneType.HardwareInfo, SmartVueSceneFunction.DisplayVersion)
+                AddNewScene(SmartVueSceneType.DisplayHardwareInfo, SmartVueSceneFunction.ShowHardwareInfo)
             Case "CalibrateSpaceTemp"
-                AddNewScene(SmartVueSceneType.TemperatureCalibration, SmartVueSceneFunction.Edit)
+                AddNewScene(SmartVueSceneType.CalibrateSpaceTemp, SmartVueSceneFunction.EditWithUpAndDown)
             Case "CalibrateHumidity"
-                AddNewScene(SmartVueSceneType.HumidityCalibration, SmartVueSceneFunction.Edit)
+                AddNewScene(SmartVueSceneType.CalibrateHumidity, SmartVueSceneFunction.EditWithUpAndDown)
             Case "CalibrateCO2"
             Case "EditSubnetId"
-                AddNewScene(SmartVueSceneType.SubnetId, SmartVueSceneFunction.Adjust)
+                AddNewScene(SmartVueSceneType.EditSubnetId, SmartVueSceneFunction.EditInternalConfiguration)
             Case "EditDateTime"
-                AddNewScene(SmartVueSceneType.DateTime, SmartVueSceneFunction.DateTimeCalibration)
+                AddNewScene(SmartVueSceneType.EditDateTime, SmartVueSceneFunction.EditDateTime)
             Case "AdjustContrast"
-                AddNewScene(SmartVueSceneType.Brightness, SmartVueSceneFunction.Adjust)
+                AddNewScene(SmartVueSceneType.Brightness, SmartVueSceneFunction.EditInternalConfiguration)
             Case "AdjustMotionSensitivity"
-                AddNewScene(SmartVueSceneType.MotionSensitivity, SmartVueSceneFunction.Adjust)
+                AddNewScene(SmartVueSceneType.AdjustMotionSensitivity, SmartVueSceneFunction.EditInternalConfiguration)
             Case "AddSubMenu"
-                AddNewScene(SmartVueSceneType.Menu, SmartVueSceneFunction.Normal)
+                AddNewScene(SmartVueSceneType.SubMenu, SmartVueSceneFunction.NormalDisplay)
             Case "AddValueRegister"
                 AddNewRegister(GetType(SmartVueValueRegister))
             Case "EcoVueIconRegister"
@@ -125,15 +125,15 @@ Partial Public Class IPSmartVueSceneConfigurator
             Dim newScene As SmartVueScene = m_SceneManager.CreateScene(sceneType, sceneFunction, CType(Me.utwMenu.SelectedNodes(0).Tag, SmartVueScene).Section)
             newScene.Timeout.Value = Me.Resource.Config.DefaultSceneTimeout.Value
 
-            If (newScene.SceneType = SmartVueSceneType.Temperature) OrElse newScene.SceneType = SmartVueSceneType.TemperatureCalibration Then
+            If (newScene.SceneType = SmartVueSceneType.DisplaySpaceTemperature) OrElse newScene.SceneType = SmartVueSceneType.CalibrateSpaceTemp Then
                 ' IIf returns Object, hence the CInt. The value is then cast from SmartVueUnitIcon
                 ' to SmartVueUnit, so this relies on the C and F members having the same numbers
                 ' in both enums. SI gives Celsius; any other measurement system gives Fahrenheit.
-                Dim unit As SmartVueUnit = CType(CInt(IIf(Me.Resource.ResourceManager.Project.MeasurementSystem = MeasurementSystem.SI, SmartVueUnitIcon.C, SmartVueUnitIcon.F)), SmartVueUnit)
+                Dim unit As SmartVueUnit = CType(CInt(IIf(Me.Resource.ResourceManager.Project.MeasurementSystem = MeasurementSystem.SI, SmartVueUnitIcon.DegreesCelsius, SmartVueUnitIcon.DegreesFahrenheit)), SmartVueUnit)
                 newScene.UnitIcon.Value = New SmartVueValueHolder(unit)
             End If
 
-            If (newScene.SceneType = SmartVueSceneType.MotionSensitivity) Then
+            If (newScene.SceneType = SmartVueSceneType.AdjustMotionSensitivity) Then
                 ' This overrides the configured default timeout set above, so it has to stay after
                 ' that assignment.
                 newScene.Timeout.Value = 600

@@ -93,7 +93,7 @@ Partial Public Class IPSmartVueSceneConfigurator
         Me.npeEnumRegisterWritePriority.PropertyName = "Write priority:"
         Me.npeEnumRegisterWritePriority.Size = New System.Drawing.Size(280, 25)
         Me.npeEnumRegisterWritePriority.TabIndex = 60
-        Me.npeEnumRegisterWritePriority.UnitsDisplayMode = Braretix.Network.Win.UnitsDisplayMode.Right
+        Me.npeEnumRegisterWritePriority.UnitsDisplayMode = Braretix.Network.Win.UnitsDisplayMode.FullName
         '
         'epeUnitRegisterSelection
         '
@@ -158,7 +158,7 @@ Partial Public Class IPSmartVueSceneConfigurator
         Me.npeIconStartBase.PropertyName = "Start value:"
         Me.npeIconStartBase.Size = New System.Drawing.Size(280, 28)
         Me.npeIconStartBase.TabIndex = 64
-        Me.npeIconStartBase.UnitsDisplayMode = Braretix.Network.Win.UnitsDisplayMode.Right
+        Me.npeIconStartBase.UnitsDisplayMode = Braretix.Network.Win.UnitsDisplayMode.FullName
         '
         'dgvIconMembers
         '
@@ -262,7 +262,7 @@ Partial Public Class IPSmartVueSceneConfigurator
         Me.npeDelayRegisterWritePriority.PropertyName = "Write priority:"
         Me.npeDelayRegisterWritePriority.Size = New System.Drawing.Size(280, 25)
         Me.npeDelayRegisterWritePriority.TabIndex = 61
-        Me.npeDelayRegisterWritePriority.UnitsDisplayMode = Braretix.Network.Win.UnitsDisplayMode.Right
+        Me.npeDelayRegisterWritePriority.UnitsDisplayMode = Braretix.Network.Win.UnitsDisplayMode.FullName
         '
         'NumericPropertyEditor16
         '
@@ -280,7 +280,7 @@ Partial Public Class IPSmartVueSceneConfigurator
         Me.NumericPropertyEditor16.RangeVisible = False
         Me.NumericPropertyEditor16.Size = New System.Drawing.Size(280, 25)
         Me.NumericPropertyEditor16.TabIndex = 56
-        Me.NumericPropertyEditor16.UnitsDisplayMode = Braretix.Network.Win.UnitsDisplayMode.Right
+        Me.NumericPropertyEditor16.UnitsDisplayMode = Braretix.Network.Win.UnitsDisplayMode.FullName
         '
         'bpeDisplay
         '
@@ -336,7 +336,7 @@ Partial Public Class IPSmartVueSceneConfigurator
         Me.npeValidityRegisterWritePriority.PropertyName = "Write priority:"
         Me.npeValidityRegisterWritePriority.Size = New System.Drawing.Size(280, 25)
         Me.npeValidityRegisterWritePriority.TabIndex = 61
-        Me.npeValidityRegisterWritePriority.UnitsDisplayMode = Braretix.Network.Win.UnitsDisplayMode.Right
+        Me.npeValidityRegisterWritePriority.UnitsDisplayMode = Braretix.Network.Win.UnitsDisplayMode.FullName
         '
         'epeValidityRegisterBacnetObj
         '

@@ -21,13 +21,13 @@ Partial Public Class IPSmartVueSceneConfigurator
         ' cannot be renamed.
         If parentNode.Key = "Scenes" Then
             node.Override.LabelEdit = Infragistics.Win.DefaultableBoolean.False
-            If smartVueObject Is m_SceneManager.RootScenes(SmartVueSceneSection.MainRolling) Then
+            If smartVueObject Is m_SceneManager.RootScenes(SmartVueSceneSection.MainRollingScenes) Then
                 node.Key = "MainRollingScenes"
             ElseIf smartVueObject Is m_SceneManager.RootScenes(SmartVueSceneSection.QuickEdit) Then
                 node.Key = "QuickEditScenes"
-            ElseIf smartVueObject Is m_SceneManager.RootScenes(SmartVueSceneSection.Menu) Then
+            ElseIf smartVueObject Is m_SceneManager.RootScenes(SmartVueSceneSection.MenuScenes) Then
                 node.Key = "MenuScenes"
-            ElseIf smartVueObject Is m_SceneManager.RootScenes(SmartVueSceneSection.AdvancedMenu) Then
+            ElseIf smartVueObject Is m_SceneManager.RootScenes(SmartVueSceneSection.AdvancedMenuScenes) Then
                 node.Key = "AdvancedMenuScenes"
             End If
         End If
@@ -54,17 +54,17 @@ Partial Public Class IPSmartVueSceneConfigurator
                 Dim sceneEntity As SmartVueScene = CType(smartVueObject, SmartVueScene)
                 If sceneEntity.ParentScene Is Nothing Then
                     Select Case sceneEntity.Section
-                        Case SmartVueSceneSection.MainRolling
+                        Case SmartVueSceneSection.MainRollingScenes
                             Return NodeImage.MainRolling
                         Case SmartVueSceneSection.QuickEdit
                             Return NodeImage.QuikEdit
-                        Case SmartVueSceneSection.Menu
+                        Case SmartVueSceneSection.MenuScenes
                             Return NodeImage.Menu
-                        Case SmartVueSceneSection.AdvancedMenu
+                        Case SmartVueSceneSection.AdvancedMenuScenes
                             Return NodeImage.AdvancedMenu
                     End Select
                 Else
-                    If sceneEntity.SceneType = SmartVueSceneType.SubMenu OrElse sceneEntity.SceneType = SmartVueSceneType.EnumerationSubMenu Then
+                    If sceneEntity.SceneType = SmartVueSceneType.SubMenu OrElse sceneEntity.SceneType = SmartVueSceneType.ReadOnlySubMenu Then
                         Return NodeImage.SubMenu
                     Else
                         Return NodeImage.Scene
@@ -168,7 +168,7 @@ Partial Public Class IPSmartVueSceneConfigurator
         Dim ptClient As Point = Me.PointToClient(New Point(e.X, e.Y))
         Dim dropNode As Infragistics.Win.UltraWinTree.UltraTreeNode = utwMenu.GetNodeFromPoint(ptClient)
         ' Valid targets are non-root scenes whose parent is not an enumeration submenu.
-        If dropNode Is Nothing OrElse Not TypeOf dropNode.Tag Is SmartVueScene OrElse CType(dropNode.Tag, SmartVueScene).ParentScene Is Nothing OrElse (CType(dropNode.Tag, SmartVueScene).ParentScene IsNot Nothing AndAlso CType(dropNode.Tag, SmartVueScene).ParentScene.SceneType = SmartVueSceneType.EnumerationSubMenu) Then
+        If dropNode Is Nothing OrElse Not TypeOf dropNode.Tag Is SmartVueScene OrElse CType(dropNode.Tag, SmartVueScene).ParentScene Is Nothing OrElse (CType(dropNode.Tag, SmartVueScene).ParentScene IsNot Nothing AndAlso CType(dropNode.Tag, SmartVueScene).ParentScene.SceneType = SmartVueSceneType.ReadOnlySubMenu) Then
             e.Effect = DragDropEffects.None
             m_DrawFilter.ClearDropHighlight()
             Return
@@ -201,18 +201,18 @@ Partial Public Class IPSmartVueSceneConfigurator
 
                 Try
 
-                    If m_DrawFilter.DropLinePosition = DropLinePosition.Above Then
+                    If m_DrawFilter.DropLinePosition = DropLinePosition.AboveNode Then
                         sceneToMove.Remove()
                         ' The scene is removed before IndexOf is taken, so the index reflects the
                         ' list without it. For example, moving item 1 above item 3 of one parent
                         ' gives IndexOf 2, and the scene lands between the old items 2 and 3.
                         dropScene.ParentScene.ChildrenScenes.Insert(dropScene.ParentScene.ChildrenScenes.IndexOf(dropScene), sceneToMove)
 
-                    ElseIf m_DrawFilter.DropLinePosition = DropLinePosition.Below Then
+                    ElseIf m_DrawFilter.DropLinePosition = DropLinePosition.BelowNode Then
                         sceneToMove.Remove()
                         dropScene.ParentScene.ChildrenScenes.Insert(dropScene.ParentScene.ChildrenScenes.IndexOf(dropScene) + 1, sceneToMove)
 
-                    ElseIf m_DrawFilter.DropLinePosition = DropLinePosition.Middle Then
+                    ElseIf m_DrawFilter.DropLinePosition = DropLinePosition.OnNode Then
                         sceneToMove.Remove()
                         ' Middle appends the scene as the last child of the target.
                         dropScene.ChildrenScenes.Add(sceneToMove)
@@ -245,7 +245,7 @@ Partial Public Class IPSmartVueSceneConfigurator
             Return False
         End If
 
-        Return CType(obj, SmartVueScene).ParentScene IsNot Nothing AndAlso CType(obj, SmartVueScene).ParentScene.SceneType <> SmartVueSceneType.EnumerationSubMenu
+        Return CType(obj, SmartVueScene).ParentScene IsNot Nothing AndAlso CType(obj, SmartVueScene).ParentScene.SceneType <> SmartVueSceneType.ReadOnlySubMenu
     End Function
 
     Private Sub m_DrawFilter_Invalidate(ByVal sender As Object, ByVal e As System.EventArgs) Handles m_DrawFilter.Invalidate
@@ -260,9 +260,9 @@ Partial Public Class IPSmartVueSceneConfigurator
             m_DrawFilter.EdgeSensitivity = CInt(Me.utwMenu.SelectedNodes(0).Bounds.Height / 3)
             ' Root scenes only accept Middle, which appends a child. Submenus also accept Above
             ' and Below.
-            e.StatesAllowed = CInt(IIf(CType(e.Node.Tag, SmartVueScene).ParentScene Is Nothing, DropLinePosition.Middle, DropLinePosition.Above Or DropLinePosition.Below Or DropLinePosition.Middle))
+            e.StatesAllowed = CInt(IIf(CType(e.Node.Tag, SmartVueScene).ParentScene Is Nothing, DropLinePosition.OnNode, DropLinePosition.AboveNode Or DropLinePosition.BelowNode Or DropLinePosition.OnNode))
         Else
-            e.StatesAllowed = DropLinePosition.Above Or DropLinePosition.Below
+            e.StatesAllowed = DropLinePosition.AboveNode Or DropLinePosition.BelowNode
             m_DrawFilter.EdgeSensitivity = CInt(Me.utwMenu.SelectedNodes(0).Bounds.Height / 2)
         End If
     End Sub
@@ -321,7 +321,7 @@ Partial Public Class IPSmartVueSceneConfigurator
         ' IIf evaluates both branches, so both the StandardRegisters and SharedRegisters nodes
         ' must exist even though only one is used. Any section other than Standard goes under
         ' SharedRegisters.
-        Dim parentNode As Infragistics.Win.UltraWinTree.UltraTreeNode = CType(IIf(e.Register.Section = SmartVueRegisterSection.Standard, Me.utwMenu.Nodes("Registers").Nodes("StandardRegisters"), Me.utwMenu.Nodes("Registers").Nodes("SharedRegisters")), Infragistics.Win.UltraWinTree.UltraTreeNode)
+        Dim parentNode As Infragistics.Win.UltraWinTree.UltraTreeNode = CType(IIf(e.Register.Section = SmartVueRegisterSection.StandardRegisters, Me.utwMenu.Nodes("Registers").Nodes("StandardRegisters"), Me.utwMenu.Nodes("Registers").Nodes("SharedRegisters")), Infragistics.Win.UltraWinTree.UltraTreeNode)
         AddItemIntoView(e.Register, parentNode, -1, m_SelectAddedTreeNode, m_InvokeBeginEdit)
     End Sub
 
@@ -374,7 +374,7 @@ Partial Public Class IPSmartVueSceneConfigurator
 
     Private Sub SmartVueTextSectionValueChanged(ByVal value As ISmartVueValueHolder)
         ' The text editors are usable only when the value comes from a register.
-        Dim b As Boolean = (value.ValueSelect = SmartVueValueHolder.ValueType.Register)
+        Dim b As Boolean = (value.ValueSelect = SmartVueValueSelect.TextValue)
         Me.tpeSceneText.Enabled = b
         Me.tpePasswordSceneText.Enabled = b
         Me.tpeGroupEnumSceneText.Enabled = b
@@ -386,7 +386,7 @@ Partial Public Class IPSmartVueSceneConfigurator
         Dim selectedScene As SmartVueScene = CType(Me.utwMenu.SelectedNodes(0).Tag, SmartVueScene)
 
         ' Scenes whose function is Binds keep their filters and function unchanged.
-        If selectedScene.SceneFunction.Value = SmartVueSceneFunction.Binds Then
+        If selectedScene.SceneFunction.Value = SmartVueSceneFunction.ExtendedDisplay Then
             Return
         End If
 
@@ -408,25 +408,25 @@ Partial Public Class IPSmartVueSceneConfigurator
                 ' types not listed leave SceneFunction as it was.
                 Select Case CType(e.NewValue, SmartVueEnumRegister).IconType
                     Case GetType(SmartVueUnitIcon)
-                        selectedScene.SceneFunction.Value = SmartVueSceneFunction.AddUnitIcon
+                        selectedScene.SceneFunction.Value = SmartVueSceneFunction.SelectUnitIconGroup
                     Case GetType(SmartVueFanSpeedIcon)
-                        selectedScene.SceneFunction.Value = SmartVueSceneFunction.AddFanSpeedIcon
+                        selectedScene.SceneFunction.Value = SmartVueSceneFunction.SelectFanSpeedIconGroup
                     Case GetType(SmartVueHvacModeIcon)
-                        selectedScene.SceneFunction.Value = SmartVueSceneFunction.AddHVACModeIcon
+                        selectedScene.SceneFunction.Value = SmartVueSceneFunction.SelectHvacModeIconGroup
                     Case GetType(SmartVueOccupancyIcon)
-                        selectedScene.SceneFunction.Value = SmartVueSceneFunction.AddOccupancyIcon
+                        selectedScene.SceneFunction.Value = SmartVueSceneFunction.SelectOccupancyIconGroup
                     Case GetType(SmartVueEcoVueIcon)
-                        selectedScene.SceneFunction.Value = SmartVueSceneFunction.AddEcoVueIcon
+                        selectedScene.SceneFunction.Value = SmartVueSceneFunction.SelectEcoVueIconGroup
                     Case GetType(SmartVueAlarmIcon)
-                        selectedScene.SceneFunction.Value = SmartVueSceneFunction.AddAlarmIcon
+                        selectedScene.SceneFunction.Value = SmartVueSceneFunction.SelectAlarmIconGroup
                     Case GetType(SmartVueLightIcon)
-                        selectedScene.SceneFunction.Value = SmartVueSceneFunction.AddLightIcon
+                        selectedScene.SceneFunction.Value = SmartVueSceneFunction.SelectLightIconGroup
                     Case GetType(SmartVueBlindIcon)
-                        selectedScene.SceneFunction.Value = SmartVueSceneFunction.AddBlindsIcon
+                        selectedScene.SceneFunction.Value = SmartVueSceneFunction.SelectBlindIconGroup
                     Case GetType(SmartVueTemperatureIcon)
-                        selectedScene.SceneFunction.Value = SmartVueSceneFunction.AddTemperatureIcon
+                        selectedScene.SceneFunction.Value = SmartVueSceneFunction.SelectTemperatureIconGroup
                     Case GetType(SmartVueClockIcon)
-                        selectedScene.SceneFunction.Value = SmartVueSceneFunction.AddClockIcon
+                        selectedScene.SceneFunction.Value = SmartVueSceneFunction.SelectClockIconGroup
                 End Select
             End If
         End If
@@ -437,7 +437,7 @@ Partial Public Class IPSmartVueSceneConfigurator
         Dim selectedScene As SmartVueScene = CType(Me.utwMenu.SelectedNodes(0).Tag, SmartVueScene)
         ' The increment editor is shown only for editing scenes that are not bound to the
         ' SceneCurrentValue default register, and is hidden when the precision is 7.
-        Me.epeIncrement.Visible = (SmartVueSceneManager.IsEditingScene(selectedScene) AndAlso selectedScene.SceneValue.Value IsNot m_SceneManager.DefaultRegisters(SmartVueInternalRegisterId.SceneCurrentValue) AndAlso e.NewValue <> 7)
+        Me.epeIncrement.Visible = (SmartVueSceneManager.IsEditingScene(selectedScene) AndAlso selectedScene.SceneValue.Value IsNot m_SceneManager.DefaultRegisters(SmartVueDefaultRegisters.MacAddress) AndAlso e.NewValue <> 7)
         If Me.epeIncrement.Visible Then
             UpdateIncrementValueLabels()
         End If

@@ -174,7 +174,7 @@ Partial Class IPSmartVueSceneConfigurator
         Me.BacnetUnitPropertyEditor2.PropertyName = "Object unit:"
         Me.BacnetUnitPropertyEditor2.Size = New System.Drawing.Size(408, 25)
         Me.BacnetUnitPropertyEditor2.TabIndex = 62
-        Me.BacnetUnitPropertyEditor2.UnitsDisplayMode = Braretix.Gpl.UI.UIPlatforms.Bacnet.UnitNameModeDisplay.ShortOnly
+        Me.BacnetUnitPropertyEditor2.UnitsDisplayMode = Braretix.Gpl.UI.UIPlatforms.Bacnet.UnitNameModeDisplay.ShortName
         Me.NumericPropertyEditor6.AutoResizePropertyNameInContainer = True
         Me.NumericPropertyEditor6.BackColor = System.Drawing.Color.Transparent
         Me.NumericPropertyEditor6.BindingSourceIndicatorPosition = Braretix.Network.Win.PropertyEditorBindingSourceIndicatorPosition.Left

@@ -73,10 +73,10 @@ Partial Public Class IPSmartVueSceneConfigurator
 
         ' Each sensor node is shown only when the current model supports that input type. The
         ' model-type change handler calls this again.
-        Me.utwMenu.Nodes("ModuleOptions").Nodes("SpaceTempProps").Visible = Resource.SupportsInputType(SmartVueInputType.TemperatureHA)
+        Me.utwMenu.Nodes("ModuleOptions").Nodes("SpaceTempProps").Visible = Resource.SupportsInputType(SmartVueInputType.SpaceTemp)
         Me.utwMenu.Nodes("ModuleOptions").Nodes("HumidityProps").Visible = Resource.SupportsInputType(SmartVueInputType.Humidity)
         Me.utwMenu.Nodes("ModuleOptions").Nodes("CO2Props").Visible = Resource.SupportsInputType(SmartVueInputType.CO2)
-        Me.utwMenu.Nodes("ModuleOptions").Nodes("OccupancyProps").Visible = Resource.SupportsInputType(SmartVueInputType.OccupancyIR)
+        Me.utwMenu.Nodes("ModuleOptions").Nodes("OccupancyProps").Visible = Resource.SupportsInputType(SmartVueInputType.Motion)
 
     End Sub
 
@@ -464,12 +464,12 @@ Partial Public Class IPSmartVueSceneConfigurator
         ' Root scenes have no view of their own, so the current view stays as it is.
         If scene.ParentScene IsNot Nothing Then
             Me.utabFunction.SelectedTab = Nothing
-            If scene.SceneType = SmartVueSceneType.SubMenu OrElse scene.SceneType = SmartVueSceneType.BundleControl OrElse scene.SceneType = SmartVueSceneType.UpOneLevel Then
+            If scene.SceneType = SmartVueSceneType.SubMenu OrElse scene.SceneType = SmartVueSceneType.Menu_P OrElse scene.SceneType = SmartVueSceneType.UpOneLevel Then
                 Me.utabMain.SelectedTab = Me.utabpSubMenu.Tab
                 LoadConditions(Me.epeMenuSceneCondition)
                 ' SubMenu and BundleControl share the "Menu Scene" caption. UpOneLevel is the only
                 ' other type that reaches this line.
-                Me.ogbSceneMenu.Text = CStr(IIf(scene.SceneType = SmartVueSceneType.SubMenu OrElse scene.SceneType = SmartVueSceneType.BundleControl, "Menu Scene", "Up One Level Scene"))
+                Me.ogbSceneMenu.Text = CStr(IIf(scene.SceneType = SmartVueSceneType.SubMenu OrElse scene.SceneType = SmartVueSceneType.Menu_P, "Menu Scene", "Up One Level Scene"))
                 Me.ogbSceneMenu.ObjectToBind = scene
             Else
                 Me.utabMain.SelectedTab = Me.utabpScene.Tab
@@ -480,7 +480,7 @@ Partial Public Class IPSmartVueSceneConfigurator
                 SmartVueIconSelection.LoadIconGroups(scene)
                 ' The icon programmer is hidden for ChangeRegisters scenes and shown for every
                 ' other function.
-                Me.ogbIconsSelection.SetProgrammerVisible(Not (scene.SceneFunction.Value = SmartVueSceneFunction.ChangeRegisters), True)
+                Me.ogbIconsSelection.SetProgrammerVisible(Not (scene.SceneFunction.Value = SmartVueSceneFunction.ChangeRegister), True)
 
                 ObjectBindingHelper.DistributeObjectToChildren(Me.utabFunction.SelectedTab.TabPage, scene)
 
@@ -499,19 +499,19 @@ Partial Public Class IPSmartVueSceneConfigurator
         Select Case scene.SceneFunction.Value
             Case SmartVueSceneFunction.NormalDisplay
                 InitializeControlsInNormalDisplay(scene)
-            Case SmartVueSceneFunction.EditTemperatureandHumidity, SmartVueSceneFunction.EditTemperatureOnly
+            Case SmartVueSceneFunction.EditWithUpAndDown, SmartVueSceneFunction.UseRotarySelector
                 InitializeControlsInEditDisplay(scene)
-            Case SmartVueSceneFunction.InternalConfiguration
+            Case SmartVueSceneFunction.EditInternalConfiguration
                 InitializeControlsInEditInternalConfiguration(scene)
-            Case SmartVueSceneFunction.EditPassword
+            Case SmartVueSceneFunction.PasswordValidation
                 InitializeControlsInPasswordDisplay()
-            Case SmartVueSceneFunction.ChangeRegisters
+            Case SmartVueSceneFunction.ChangeRegister
                 InitializeControlsInChangeRegisterDisplay()
-            Case SmartVueSceneFunction.HardwareInfo
+            Case SmartVueSceneFunction.ShowHardwareInfo
                 InitializeControlsInHardwareInfoDisplay()
-            Case SmartVueSceneFunction.StringEnumResult
+            Case SmartVueSceneFunction.SelectStringEnumeration
                 InitializeControlsInStringEnumerationDisplay()
-            Case SmartVueSceneFunction.ValueEnumResult
+            Case SmartVueSceneFunction.SelectValueEnumeration
                 InitializeControlsInValueEnumerationDisplay(scene)
             Case SmartVueSceneFunction.EditDateTime
                 InitializeControlsInEditDateTimeDisplay(scene)

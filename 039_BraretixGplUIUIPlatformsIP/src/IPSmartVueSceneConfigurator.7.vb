@@ -24,9 +24,9 @@ Partial Public Class IPSmartVueSceneConfigurator
 
          Case SmartVueRegisterType.Value
             Me.InitializeValueRegisterControls(CType(register, SmartVueValueRegister))
-         Case SmartVueRegisterType.Enum
+         Case SmartVueRegisterType.Enumeration
             Me.InitializeEnumerationRegisterControls(CType(register, SmartVueEnumRegister))
-         Case SmartVueRegisterType.ValidityBitField
+         Case SmartVueRegisterType.EnumValidityBitField
             Me.InitializeValidityBitFieldRegisterControls(CType(register, SmartVueValidityBitRegister))
          Case SmartVueRegisterType.Delay
             Me.InitializeDelayRegisterControls(CType(register, SmartVueDelayRegister))
@@ -109,19 +109,19 @@ Partial Public Class IPSmartVueSceneConfigurator
       ' The default register index follows the measured quantity: 0 for space temperature, 1
       ' for humidity and 2 for CO2. The calibrate scenes in InitializeControlsInEditDisplay use
       ' the same indices.
-      If scene.SceneType = SmartVueSceneType.DisplaySpaceTempScene Then
+      If scene.SceneType = SmartVueSceneType.DisplaySpaceTemperature Then
          Dim item As New Braretix.Network.Win.CustomEnumItem(Me.m_SceneManager.DefaultRegisters(0))
-         item.DisplayMode = Braretix.Network.Win.CustomEnumDisplayMode.CodeValue
+         item.DisplayMode = Braretix.Network.Win.CustomEnumDisplayMode.NumericValue
          Me.epeSceneRegisters.CustomEnumItems.Add(item)
          Me.ogbSceneParameters.Text = "Display Space Temp Scene"
       ElseIf scene.SceneType = SmartVueSceneType.DisplayRelativeHumidity Then
          Dim item As New Braretix.Network.Win.CustomEnumItem(Me.m_SceneManager.DefaultRegisters(1))
-         item.DisplayMode = Braretix.Network.Win.CustomEnumDisplayMode.CodeValue
+         item.DisplayMode = Braretix.Network.Win.CustomEnumDisplayMode.NumericValue
          Me.epeSceneRegisters.CustomEnumItems.Add(item)
          Me.ogbSceneParameters.Text = "Display Relative Humidity Scene"
       ElseIf scene.SceneType = SmartVueSceneType.DisplayCO2 Then
          Dim item As New Braretix.Network.Win.CustomEnumItem(Me.m_SceneManager.DefaultRegisters(2))
-         item.DisplayMode = Braretix.Network.Win.CustomEnumDisplayMode.CodeValue
+         item.DisplayMode = Braretix.Network.Win.CustomEnumDisplayMode.NumericValue
          Me.epeSceneRegisters.CustomEnumItems.Add(item)
          Me.ogbSceneParameters.Text = "Display CO2 Scene"
       Else
@@ -132,7 +132,7 @@ Partial Public Class IPSmartVueSceneConfigurator
 
       ' Only DisplayValue scenes get the editor. The other display types show their register as
       ' text. IIf returns Object, which is why the cast is needed.
-      Me.epeSceneRegisters.DisplayMode = CType(IIf(scene.SceneType = SmartVueSceneType.DisplayValue, Braretix.Network.Win.PropertyEditorDisplayMode.Editor, Braretix.Network.Win.PropertyEditorDisplayMode.Text), Braretix.Network.Win.PropertyEditorDisplayMode)
+      Me.epeSceneRegisters.DisplayMode = CType(IIf(scene.SceneType = SmartVueSceneType.NormalScene, Braretix.Network.Win.PropertyEditorDisplayMode.Standard, Braretix.Network.Win.PropertyEditorDisplayMode.Label), Braretix.Network.Win.PropertyEditorDisplayMode)
 
       Me.tpeSceneRegisters.ProgrammerVisible = False
       Me.bpeEditRealTime.ProgrammerVisible = False
@@ -157,7 +157,7 @@ Partial Public Class IPSmartVueSceneConfigurator
       Me.utabFunction.SelectedTab = Me.utabDisplayOrEdit.Tab
       ' This generic title is set first. The branches below replace it for MAC address and
       ' calibrate scenes.
-      If scene.SceneFunction.Value = SmartVueSceneFunction.Edit Then
+      If scene.SceneFunction.Value = SmartVueSceneFunction.EditWithUpAndDown Then
          Me.ogbSceneParameters.Text = "Edit Scene"
       Else
          Me.ogbSceneParameters.Text = "Display and Edit Scene"
@@ -167,9 +167,9 @@ Partial Public Class IPSmartVueSceneConfigurator
       Me.LoadRegisters(Me.epeEditedSceneRegisters, GetType(SmartVueValueRegister), False)
       Me.LoadConditions(Me.epeConditions)
 
-      If scene.SceneType = SmartVueSceneType.EditMacAddressScene Then
+      If scene.SceneType = SmartVueSceneType.EditMacAddress Then
          Dim item As New Braretix.Network.Win.CustomEnumItem(Me.m_SceneManager.DefaultRegisters(8))
-         item.DisplayMode = Braretix.Network.Win.CustomEnumDisplayMode.CodeValue
+         item.DisplayMode = Braretix.Network.Win.CustomEnumDisplayMode.NumericValue
          Me.epeSceneRegisters.CustomEnumItems.Add(item)
          Me.epeSceneRegisters.RefreshValue()
          ' The same item instance is added to both the displayed and the edited register
@@ -179,40 +179,40 @@ Partial Public Class IPSmartVueSceneConfigurator
 
          Me.ogbSceneParameters.Text = "Edit MAC Address Scene"
 
-      ElseIf scene.SceneType = SmartVueSceneType.CalibrateSpaceTempScene Then
+      ElseIf scene.SceneType = SmartVueSceneType.CalibrateSpaceTemp Then
          Dim item As New Braretix.Network.Win.CustomEnumItem(Me.m_SceneManager.DefaultRegisters(0))
-         item.DisplayMode = Braretix.Network.Win.CustomEnumDisplayMode.CodeValue
+         item.DisplayMode = Braretix.Network.Win.CustomEnumDisplayMode.NumericValue
          Me.epeSceneRegisters.CustomEnumItems.Add(item)
          Me.epeSceneRegisters.RefreshValue()
          Me.ogbSceneParameters.Text = "Calibrate Space Temp Scene"
       ElseIf scene.SceneType = SmartVueSceneType.CalibrateHumidity Then
          Dim item As New Braretix.Network.Win.CustomEnumItem(Me.m_SceneManager.DefaultRegisters(1))
-         item.DisplayMode = Braretix.Network.Win.CustomEnumDisplayMode.CodeValue
+         item.DisplayMode = Braretix.Network.Win.CustomEnumDisplayMode.NumericValue
          Me.epeSceneRegisters.CustomEnumItems.Add(item)
          Me.epeSceneRegisters.RefreshValue()
          Me.ogbSceneParameters.Text = "Calibrate Humidity Scene"
       ElseIf scene.SceneType = SmartVueSceneType.CalibrateCO2 Then
          Dim item As New Braretix.Network.Win.CustomEnumItem(Me.m_SceneManager.DefaultRegisters(2))
-         item.DisplayMode = Braretix.Network.Win.CustomEnumDisplayMode.CodeValue
+         item.DisplayMode = Braretix.Network.Win.CustomEnumDisplayMode.NumericValue
          Me.epeSceneRegisters.CustomEnumItems.Add(item)
          Me.epeSceneRegisters.RefreshValue()
          Me.ogbSceneParameters.Text = "Calibrate CO2 Scene"
       End If
 
-      Me.epeSceneRegisters.DisplayMode = CType(IIf(scene.SceneType = SmartVueSceneType.DisplayValue, Braretix.Network.Win.PropertyEditorDisplayMode.Editor, Braretix.Network.Win.PropertyEditorDisplayMode.Text), Braretix.Network.Win.PropertyEditorDisplayMode)
-      Me.epeEditedSceneRegisters.DisplayMode = CType(IIf(scene.SceneType = SmartVueSceneType.DisplayValue, Braretix.Network.Win.PropertyEditorDisplayMode.Editor, Braretix.Network.Win.PropertyEditorDisplayMode.Text), Braretix.Network.Win.PropertyEditorDisplayMode)
+      Me.epeSceneRegisters.DisplayMode = CType(IIf(scene.SceneType = SmartVueSceneType.NormalScene, Braretix.Network.Win.PropertyEditorDisplayMode.Standard, Braretix.Network.Win.PropertyEditorDisplayMode.Label), Braretix.Network.Win.PropertyEditorDisplayMode)
+      Me.epeEditedSceneRegisters.DisplayMode = CType(IIf(scene.SceneType = SmartVueSceneType.NormalScene, Braretix.Network.Win.PropertyEditorDisplayMode.Standard, Braretix.Network.Win.PropertyEditorDisplayMode.Label), Braretix.Network.Win.PropertyEditorDisplayMode)
       ' The edited register editor appears only for DisplayAndEdit. Plain Edit scenes use the
       ' displayed register alone.
-      Me.epeEditedSceneRegisters.ProgrammerVisible = (scene.SceneFunction.Value = SmartVueSceneFunction.DisplayAndEdit)
+      Me.epeEditedSceneRegisters.ProgrammerVisible = (scene.SceneFunction.Value = SmartVueSceneFunction.DisplayEditWithUpAndDown)
 
       Me.tpeSceneRegisters.ProgrammerVisible = False
       ' Real-time editing is hidden for the three calibrate scene types.
-      Me.bpeEditRealTime.ProgrammerVisible = CType(IIf(scene.SceneType = SmartVueSceneType.CalibrateSpaceTempScene OrElse scene.SceneType = SmartVueSceneType.CalibrateHumidity OrElse scene.SceneType = SmartVueSceneType.CalibrateCO2, False, True), Boolean)
-      Me.lblEditRealTime.Visible = CType(IIf(scene.SceneType = SmartVueSceneType.CalibrateSpaceTempScene OrElse scene.SceneType = SmartVueSceneType.CalibrateHumidity OrElse scene.SceneType = SmartVueSceneType.CalibrateCO2, False, True), Boolean)
+      Me.bpeEditRealTime.ProgrammerVisible = CType(IIf(scene.SceneType = SmartVueSceneType.CalibrateSpaceTemp OrElse scene.SceneType = SmartVueSceneType.CalibrateHumidity OrElse scene.SceneType = SmartVueSceneType.CalibrateCO2, False, True), Boolean)
+      Me.lblEditRealTime.Visible = CType(IIf(scene.SceneType = SmartVueSceneType.CalibrateSpaceTemp OrElse scene.SceneType = SmartVueSceneType.CalibrateHumidity OrElse scene.SceneType = SmartVueSceneType.CalibrateCO2, False, True), Boolean)
 
       ' Allow-null is hidden for the calibrate scenes and for the MAC address scene.
-      Me.bpeAllowNull.ProgrammerVisible = CType(IIf(scene.SceneType = SmartVueSceneType.CalibrateSpaceTempScene OrElse scene.SceneType = SmartVueSceneType.CalibrateHumidity OrElse scene.SceneType = SmartVueSceneType.CalibrateCO2 OrElse scene.SceneType = SmartVueSceneType.EditMacAddressScene, False, True), Boolean)
-      Me.lblAllowNull.Visible = CType(IIf(scene.SceneType = SmartVueSceneType.CalibrateSpaceTempScene OrElse scene.SceneType = SmartVueSceneType.CalibrateHumidity OrElse scene.SceneType = SmartVueSceneType.CalibrateCO2 OrElse scene.SceneType = SmartVueSceneType.EditMacAddressScene, False, True), Boolean)
+      Me.bpeAllowNull.ProgrammerVisible = CType(IIf(scene.SceneType = SmartVueSceneType.CalibrateSpaceTemp OrElse scene.SceneType = SmartVueSceneType.CalibrateHumidity OrElse scene.SceneType = SmartVueSceneType.CalibrateCO2 OrElse scene.SceneType = SmartVueSceneType.EditMacAddress, False, True), Boolean)
+      Me.lblAllowNull.Visible = CType(IIf(scene.SceneType = SmartVueSceneType.CalibrateSpaceTemp OrElse scene.SceneType = SmartVueSceneType.CalibrateHumidity OrElse scene.SceneType = SmartVueSceneType.CalibrateCO2 OrElse scene.SceneType = SmartVueSceneType.EditMacAddress, False, True), Boolean)
 
       Me.epeSceneRegisters.ProgrammerVisible = True
       ' Is compares references, so only the exact DefaultRegisters(8) instance hides these
@@ -246,13 +246,13 @@ Partial Public Class IPSmartVueSceneConfigurator
 
       ' Each branch binds a new property that differs only by its caption. For any other scene
       ' type, both the title and the previous tpeSceneRegisters binding are left as they were.
-      If scene.SceneType = SmartVueSceneType.AdjustContrastScene Then
+      If scene.SceneType = SmartVueSceneType.AdjustContrast Then
          Me.ogbSceneParameters.Text = "Adjust Contrast Scene"
          Me.tpeSceneRegisters.ObjectToBind = New GenericProperty(Of String)(Nothing, "", "Contrast")
       ElseIf scene.SceneType = SmartVueSceneType.EditSubnetId Then
          Me.ogbSceneParameters.Text = "Edit Subnet ID Scene"
          Me.tpeSceneRegisters.ObjectToBind = New GenericProperty(Of String)(Nothing, "", "Subnet ID")
-      ElseIf scene.SceneType = SmartVueSceneType.AdjustMotionSensitivityScene Then
+      ElseIf scene.SceneType = SmartVueSceneType.AdjustMotionSensitivity Then
          Me.ogbSceneParameters.Text = "Adjust Motion Sensitivity Scene"
          Me.tpeSceneRegisters.ObjectToBind = New GenericProperty(Of String)(Nothing, "", "Motion Sensitivity")
       End If
@@ -335,17 +335,17 @@ Partial Public Class IPSmartVueSceneConfigurator
       ' Wireless commissioning fixes both the register and the text section to constant
       ' registers. For that reason both editors switch to text mode, and the filter, blink and
       ' real-time controls are hidden.
-      Dim isWirelessCommScene As Boolean = scene.SceneType = SmartVueSceneType.WirelessCommissioningScene
+      Dim isWirelessCommScene As Boolean = scene.SceneType = SmartVueSceneType.WirelessCommissioning
       If isWirelessCommScene Then
          ' ConstantRegisters(1) goes to the register editor and ConstantRegisters(2) to the
          ' text section.
          Dim item As New Braretix.Network.Win.CustomEnumItem(Me.m_SceneManager.ConstantRegisters(1))
-         item.DisplayMode = Braretix.Network.Win.CustomEnumDisplayMode.CodeValue
+         item.DisplayMode = Braretix.Network.Win.CustomEnumDisplayMode.NumericValue
          Me.epeSelectValueRegisters.CustomEnumItems.Add(item)
          Me.epeSelectValueRegisters.RefreshValue()
 
          Dim item2 As New Braretix.Network.Win.CustomEnumItem(Me.m_SceneManager.ConstantRegisters(2))
-         item2.DisplayMode = Braretix.Network.Win.CustomEnumDisplayMode.CodeValue
+         item2.DisplayMode = Braretix.Network.Win.CustomEnumDisplayMode.NumericValue
          Me.epeValueEnumTextSection.CustomEnumItems.Add(item2)
          Me.epeValueEnumTextSection.RefreshValue()
 
@@ -356,14 +356,14 @@ Partial Public Class IPSmartVueSceneConfigurator
 
       opnlStringValueFilter.ProgrammerVisible = Not isWirelessCommScene
 
-      Me.epeSelectValueRegisters.DisplayMode = CType(IIf(isWirelessCommScene, Braretix.Network.Win.PropertyEditorDisplayMode.Text, Braretix.Network.Win.PropertyEditorDisplayMode.Editor), Braretix.Network.Win.PropertyEditorDisplayMode)
+      Me.epeSelectValueRegisters.DisplayMode = CType(IIf(isWirelessCommScene, Braretix.Network.Win.PropertyEditorDisplayMode.Label, Braretix.Network.Win.PropertyEditorDisplayMode.Standard), Braretix.Network.Win.PropertyEditorDisplayMode)
 
-      Me.bpeBlinkTextSelectValueEnum.Visible = Not scene.SceneType = SmartVueSceneType.WirelessCommissioningScene
-      Me.lblBlinkTextSelectValueEnum.Visible = Not scene.SceneType = SmartVueSceneType.WirelessCommissioningScene
-      Me.bpeEditRealTimeSelectValueEnum.Visible = Not scene.SceneType = SmartVueSceneType.WirelessCommissioningScene
-      Me.lblEditRealTimeSelectValueEnum.Visible = Not scene.SceneType = SmartVueSceneType.WirelessCommissioningScene
+      Me.bpeBlinkTextSelectValueEnum.Visible = Not scene.SceneType = SmartVueSceneType.WirelessCommissioning
+      Me.lblBlinkTextSelectValueEnum.Visible = Not scene.SceneType = SmartVueSceneType.WirelessCommissioning
+      Me.bpeEditRealTimeSelectValueEnum.Visible = Not scene.SceneType = SmartVueSceneType.WirelessCommissioning
+      Me.lblEditRealTimeSelectValueEnum.Visible = Not scene.SceneType = SmartVueSceneType.WirelessCommissioning
 
-      Me.epeValueEnumTextSection.DisplayMode = CType(IIf(scene.SceneType = SmartVueSceneType.WirelessCommissioningScene, Braretix.Network.Win.PropertyEditorDisplayMode.Text, Braretix.Network.Win.PropertyEditorDisplayMode.Editor), Braretix.Network.Win.PropertyEditorDisplayMode)
+      Me.epeValueEnumTextSection.DisplayMode = CType(IIf(scene.SceneType = SmartVueSceneType.WirelessCommissioning, Braretix.Network.Win.PropertyEditorDisplayMode.Label, Braretix.Network.Win.PropertyEditorDisplayMode.Standard), Braretix.Network.Win.PropertyEditorDisplayMode)
    End Sub
 
    ''' <summary>
@@ -379,7 +379,7 @@ Partial Public Class IPSmartVueSceneConfigurator
 
       ' The date/time editor is always given DefaultRegisters(9), whatever the scene type.
       Dim item As New Braretix.Network.Win.CustomEnumItem(Me.m_SceneManager.DefaultRegisters(9))
-      item.DisplayMode = Braretix.Network.Win.CustomEnumDisplayMode.CodeValue
+      item.DisplayMode = Braretix.Network.Win.CustomEnumDisplayMode.NumericValue
       Me.epeEditDateTimeRegisters.CustomEnumItems.Add(item)
       Me.epeEditDateTimeRegisters.RefreshValue()
 

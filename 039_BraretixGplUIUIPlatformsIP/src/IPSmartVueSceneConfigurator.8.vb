@@ -39,7 +39,7 @@ Partial Public Class IPSmartVueSceneConfigurator
             Me.epeEnumRegisterDefault.CustomEnumItems.Clear()
             For Each enumeration As Model.Configuration.Common.SmartVueEnumeration In Me.m_SceneManager.Enumerations
                 Dim enumItem As Network.Win.CustomEnumItem = New Network.Win.CustomEnumItem(enumeration)
-                enumItem.DisplayMode = Network.Win.CustomEnumDisplayMode.TextOnly
+                enumItem.DisplayMode = Network.Win.CustomEnumDisplayMode.CustomName
                 Me.epeEnum.CustomEnumItems.Add(enumItem)
             Next
         End If
@@ -103,7 +103,7 @@ Partial Public Class IPSmartVueSceneConfigurator
                         ' The combined list shows only DeviceStorage and Calculation
                         ' registers. The other two lists show every visible register of their
                         ' set.
-                        If register.Section = Model.Configuration.Common.SmartVueRegisterSection.DeviceStorage OrElse register.Section = Model.Configuration.Common.SmartVueRegisterSection.Calculation Then
+                        If register.Section = Model.Configuration.Common.SmartVueRegisterSection.StandardRegisters OrElse register.Section = Model.Configuration.Common.SmartVueRegisterSection.SharedRegisters Then
                             registerList.Add(register)
                         End If
                     End If
@@ -131,9 +131,9 @@ Partial Public Class IPSmartVueSceneConfigurator
             Dim bindingInfo As Model.Configuration.IP.SmartVueBindingInfo = Nothing
             ' DeviceStorage bindings are read from the resource, while Calculation bindings
             ' are read from its Config.
-            If register.Section = Model.Configuration.Common.SmartVueRegisterSection.DeviceStorage Then
+            If register.Section = Model.Configuration.Common.SmartVueRegisterSection.StandardRegisters Then
                 bindingInfo = Model.Configuration.IP.SmartVueBindingInfoObjectHelper.GetRegisterBindingInfo(Me.Resource.RegisterBindings, register)
-            ElseIf register.Section = Model.Configuration.Common.SmartVueRegisterSection.Calculation Then
+            ElseIf register.Section = Model.Configuration.Common.SmartVueRegisterSection.SharedRegisters Then
                 bindingInfo = Model.Configuration.IP.SmartVueBindingInfoObjectHelper.GetRegisterBindingInfo(Me.Resource.Config.RegisterBindings, register)
             End If
 
@@ -217,28 +217,28 @@ Partial Public Class IPSmartVueSceneConfigurator
             Case "MainRollingScenes"
                 count = "Main Rolling Scene List ({0})"
                 For Each scene As Model.Configuration.Common.SmartVueScene In Me.m_SceneManager.GetAllScenes
-                    If scene.Section = Model.Configuration.Common.SmartVueSceneSection.MainScene Then
+                    If scene.Section = Model.Configuration.Common.SmartVueSceneSection.MainRollingScenes Then
                         sceneList.Add(scene)
                     End If
                 Next
             Case "QuickEditScenes"
                 count = "Quick Edit Scene List ({0})"
                 For Each scene As Model.Configuration.Common.SmartVueScene In Me.m_SceneManager.GetAllScenes
-                    If scene.Section = Model.Configuration.Common.SmartVueSceneSection.QuickEditList Then
+                    If scene.Section = Model.Configuration.Common.SmartVueSceneSection.QuickEdit Then
                         sceneList.Add(scene)
                     End If
                 Next
             Case "MenuScenes"
                 count = "Menu Scene List ({0})"
                 For Each scene As Model.Configuration.Common.SmartVueScene In Me.m_SceneManager.GetAllScenes
-                    If scene.Section = Model.Configuration.Common.SmartVueSceneSection.MenuSection Then
+                    If scene.Section = Model.Configuration.Common.SmartVueSceneSection.MenuScenes Then
                         sceneList.Add(scene)
                     End If
                 Next
             Case "AdvancedMenuScenes"
                 count = "Advanced Menu Scene List ({0})"
                 For Each scene As Model.Configuration.Common.SmartVueScene In Me.m_SceneManager.GetAllScenes
-                    If scene.Section = Model.Configuration.Common.SmartVueSceneSection.AdvancedSubmenuSection Then
+                    If scene.Section = Model.Configuration.Common.SmartVueSceneSection.AdvancedMenuScenes Then
                         sceneList.Add(scene)
                     End If
                 Next
@@ -279,7 +279,7 @@ Partial Public Class IPSmartVueSceneConfigurator
         For Each condition As Model.Configuration.Common.SmartVueCondition In Me.m_SceneManager.Conditions
             ' Unlike the condition list view, this picker includes the default condition.
             Dim sceneVoice As New Network.Win.CustomEnumItem(condition)
-            sceneVoice.DisplayMode = Network.Win.CustomEnumDisplayMode.TextOnly
+            sceneVoice.DisplayMode = Network.Win.CustomEnumDisplayMode.CustomName
             editor.CustomEnumItems.Add(sceneVoice)
         Next
 
@@ -298,7 +298,7 @@ Partial Public Class IPSmartVueSceneConfigurator
                 ' enum registers are then listed together.
                 If registerType IsNot GetType(Model.Configuration.Common.SmartVueEnumRegister) OrElse CType(register, Model.Configuration.Common.SmartVueEnumRegister).IsIconRegister = includeIconEnumRegisters Then
                     Dim registerVoice As New Network.Win.CustomEnumItem(register)
-                    registerVoice.DisplayMode = Network.Win.CustomEnumDisplayMode.TextOnly
+                    registerVoice.DisplayMode = Network.Win.CustomEnumDisplayMode.CustomName
                     editor.CustomEnumItems.Add(registerVoice)
                 End If
             End If
@@ -317,7 +317,7 @@ Partial Public Class IPSmartVueSceneConfigurator
 
             'Add special option
             Dim specialRegisterVoice As New Network.Win.CustomEnumItem(Me.m_SceneManager.DefaultRegisters(9))
-            specialRegisterVoice.DisplayMode = Network.Win.CustomEnumDisplayMode.TextOnly
+            specialRegisterVoice.DisplayMode = Network.Win.CustomEnumDisplayMode.CustomName
             editor.CustomEnumItems.Add(specialRegisterVoice)
 
             'Add Date options
@@ -325,16 +325,16 @@ Partial Public Class IPSmartVueSceneConfigurator
             ' Date formats are offered only when the selected menu node holds a scene whose
             ' function is MenuScene. In every other case, only the special option and Text
             ' follow the registers.
-            If utwMenu.SelectedNodes.Count > 0 AndAlso TypeOf utwMenu.SelectedNodes(0).Tag Is Model.Configuration.Common.SmartVueScene AndAlso CType(utwMenu.SelectedNodes(0).Tag, Model.Configuration.Common.SmartVueScene).SceneFunction.Value = Model.Configuration.Common.SmartVueSceneFunction.MenuScene Then
+            If utwMenu.SelectedNodes.Count > 0 AndAlso TypeOf utwMenu.SelectedNodes(0).Tag Is Model.Configuration.Common.SmartVueScene AndAlso CType(utwMenu.SelectedNodes(0).Tag, Model.Configuration.Common.SmartVueScene).SceneFunction.Value = Model.Configuration.Common.SmartVueSceneFunction.MainRolling Then
 
-                dateText = [Shared].Tools.EnumTools.GetEnumMemberDescription(GetType(Model.Configuration.Common.SmartVueDateTimeFormat), Model.Configuration.Common.SmartVueDateTimeFormat.Date_DMY)
-                editor.CustomEnumItems.Add(New Network.Win.CustomEnumItem(3, dateText, dateText, New Model.Configuration.Common.SmartVueValueHolder(Model.Configuration.Common.SmartVueDateTimeFormat.Date_DMY)))
+                dateText = [Shared].Tools.EnumTools.GetEnumMemberDescription(GetType(Model.Configuration.Common.SmartVueDateTimeFormat), Model.Configuration.Common.SmartVueDateTimeFormat.Year)
+                editor.CustomEnumItems.Add(New Network.Win.CustomEnumItem(3, dateText, dateText, New Model.Configuration.Common.SmartVueValueHolder(Model.Configuration.Common.SmartVueDateTimeFormat.Year)))
 
-                dateText = [Shared].Tools.EnumTools.GetEnumMemberDescription(GetType(Model.Configuration.Common.SmartVueDateTimeFormat), Model.Configuration.Common.SmartVueDateTimeFormat.Long_Date)
-                editor.CustomEnumItems.Add(New Network.Win.CustomEnumItem(5, dateText, dateText, New Model.Configuration.Common.SmartVueValueHolder(Model.Configuration.Common.SmartVueDateTimeFormat.Long_Date)))
+                dateText = [Shared].Tools.EnumTools.GetEnumMemberDescription(GetType(Model.Configuration.Common.SmartVueDateTimeFormat), Model.Configuration.Common.SmartVueDateTimeFormat.Time)
+                editor.CustomEnumItems.Add(New Network.Win.CustomEnumItem(5, dateText, dateText, New Model.Configuration.Common.SmartVueValueHolder(Model.Configuration.Common.SmartVueDateTimeFormat.Time)))
 
-                dateText = [Shared].Tools.EnumTools.GetEnumMemberDescription(GetType(Model.Configuration.Common.SmartVueDateTimeFormat), Model.Configuration.Common.SmartVueDateTimeFormat.Date_Month_Year)
-                editor.CustomEnumItems.Add(New Network.Win.CustomEnumItem(6, dateText, dateText, New Model.Configuration.Common.SmartVueValueHolder(Model.Configuration.Common.SmartVueDateTimeFormat.Date_Month_Year)))
+                dateText = [Shared].Tools.EnumTools.GetEnumMemberDescription(GetType(Model.Configuration.Common.SmartVueDateTimeFormat), Model.Configuration.Common.SmartVueDateTimeFormat.[Date])
+                editor.CustomEnumItems.Add(New Network.Win.CustomEnumItem(6, dateText, dateText, New Model.Configuration.Common.SmartVueValueHolder(Model.Configuration.Common.SmartVueDateTimeFormat.[Date])))
             End If
 
             'Add Text option
@@ -366,7 +366,7 @@ Partial Public Class IPSmartVueSceneConfigurator
         End If
         For Each res As Model.Configuration.IP.BacnetIPHardwareOutputResource In CType(Me.Resource, Model.Configuration.ResourceUsageInfo).ResourceManager.GetResources(GetType(Model.Configuration.IP.BacnetIPHardwareOutputResource), True)
             ' PWM outputs are never offered as a binding target.
-            If res.SignalType.Value <> Model.Configuration.IP.BacnetIPOutputSignalType.Pwm Then
+            If res.SignalType.Value <> Model.Configuration.IP.BacnetIPOutputSignalType.PulseWidthModulation Then
                 resources.Add(res)
 
             End If
@@ -374,8 +374,8 @@ Partial Public Class IPSmartVueSceneConfigurator
         For Each resourceInfo As Model.Configuration.ResourceUsageInfo In resources
             ' Inputs interpreted as resistance and outputs with a resistance signal type are
             ' skipped. Only BacnetIPObjectResource items reach the list.
-            If TypeOf resourceInfo IsNot Model.Configuration.IP.BacnetIPHardwareInputResource OrElse CType(resourceInfo, Model.Configuration.IP.BacnetIPHardwareInputResource).SignalInterpretation.Value <> Model.Configuration.IP.BacnetIPInputSignalInterpretation.Resistance Then
-                If TypeOf resourceInfo IsNot Model.Configuration.IP.BacnetIPHardwareOutputResource OrElse CType(resourceInfo, Model.Configuration.IP.BacnetIPHardwareOutputResource).SignalType.Value <> Model.Configuration.IP.BacnetIPOutputSignalType.Resistance Then
+            If TypeOf resourceInfo IsNot Model.Configuration.IP.BacnetIPHardwareInputResource OrElse CType(resourceInfo, Model.Configuration.IP.BacnetIPHardwareInputResource).SignalInterpretation.Value <> Model.Configuration.IP.BacnetIPInputSignalInterpretation.Thermistor Then
+                If TypeOf resourceInfo IsNot Model.Configuration.IP.BacnetIPHardwareOutputResource OrElse CType(resourceInfo, Model.Configuration.IP.BacnetIPHardwareOutputResource).SignalType.Value <> Model.Configuration.IP.BacnetIPOutputSignalType.NotAvailable Then
 
                     If TypeOf resourceInfo Is Model.Configuration.IP.BacnetIPObjectResource Then
                         Dim bacnetObj As Model.Configuration.IP.BacnetIPObjectResource = CType(resourceInfo, Model.Configuration.IP.BacnetIPObjectResource)
@@ -428,9 +428,9 @@ Partial Public Class IPSmartVueSceneConfigurator
     ''' Returns Nothing for registers outside DeviceStorage and Calculation.
     ''' </summary>
     Private Function GetRegisterBindingInfo(register As Model.Configuration.Common.SmartVueRegister) As Model.Configuration.IP.SmartVueBindingInfo
-        If register.Section = Model.Configuration.Common.SmartVueRegisterSection.DeviceStorage Then
+        If register.Section = Model.Configuration.Common.SmartVueRegisterSection.StandardRegisters Then
             Return Model.Configuration.IP.SmartVueBindingInfoObjectHelper.GetRegisterBindingInfo(Me.Resource.RegisterBindings, register)
-        ElseIf register.Section = Model.Configuration.Common.SmartVueRegisterSection.Calculation Then
+        ElseIf register.Section = Model.Configuration.Common.SmartVueRegisterSection.SharedRegisters Then
             Return Model.Configuration.IP.SmartVueBindingInfoObjectHelper.GetRegisterBindingInfo(Me.Resource.Config.RegisterBindings, register)
         End If
 

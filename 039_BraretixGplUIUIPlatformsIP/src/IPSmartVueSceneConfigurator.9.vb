@@ -57,10 +57,10 @@ Partial Public Class IPSmartVueSceneConfigurator
         ' Nothing is removed when the binding or its register is Nothing, or when the register
         ' is in neither the Resource nor the Config section.
         If bindingInfo IsNot Nothing AndAlso bindingInfo.Register.Value IsNot Nothing Then
-            If bindingInfo.Register.Value.Section = SmartVueRegisterSection.Resource Then
+            If bindingInfo.Register.Value.Section = SmartVueRegisterSection.StandardRegisters Then
                 'binding info to a register in the dynamic list of registers
                 Resource.RegisterBindings.Remove(bindingInfo)
-            ElseIf bindingInfo.Register.Value.Section = SmartVueRegisterSection.Config Then
+            ElseIf bindingInfo.Register.Value.Section = SmartVueRegisterSection.SharedRegisters Then
                 'binding info to a register in the dymanic list of configuration objects
                 Resource.Config.RegisterBindings.Remove(bindingInfo)
             End If

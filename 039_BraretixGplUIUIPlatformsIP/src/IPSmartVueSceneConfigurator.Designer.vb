@@ -365,7 +365,7 @@ Partial Class IPSmartVueSceneConfigurator
         'bpeAllowNull
         '
         Me.bpeAllowNull.AutoResizePropertyNameInContainer = True
-        Me.bpeAllowNull.BindingSourceIndicatorPosition = Braretix.Network.Win.PropertyEditorBindingSourceIndicatorPosition.BeforePropertyName
+        Me.bpeAllowNull.BindingSourceIndicatorPosition = Braretix.Network.Win.PropertyEditorBindingSourceIndicatorPosition.Center
         Me.bpeAllowNull.BitMask = CType(0, Long)
         Me.bpeAllowNull.EditionBackColor = System.Drawing.Color.Empty
         Me.bpeAllowNull.EditionForeColor = System.Drawing.Color.Empty
@@ -381,7 +381,7 @@ Partial Class IPSmartVueSceneConfigurator
         Me.epeTextSection.AutoResizePropertyNameInContainer = True
         Me.epeTextSection.AutoSizeEditingControl = False
         Me.epeTextSection.AutoSizePropertyName = False
-        Me.epeTextSection.BindingSourceIndicatorPosition = Braretix.Network.Win.PropertyEditorBindingSourceIndicatorPosition.BeforePropertyName
+        Me.epeTextSection.BindingSourceIndicatorPosition = Braretix.Network.Win.PropertyEditorBindingSourceIndicatorPosition.Center
         Me.epeTextSection.DesignEditingControlsLeftOffset = 88
         Me.epeTextSection.EditingControlWidth = 175
         Me.epeTextSection.EditionBackColor = System.Drawing.Color.Empty
@@ -405,7 +405,7 @@ Partial Class IPSmartVueSceneConfigurator
         'bpeEditRealTime
         '
         Me.bpeEditRealTime.AutoResizePropertyNameInContainer = True
-        Me.bpeEditRealTime.BindingSourceIndicatorPosition = Braretix.Network.Win.PropertyEditorBindingSourceIndicatorPosition.BeforePropertyName
+        Me.bpeEditRealTime.BindingSourceIndicatorPosition = Braretix.Network.Win.PropertyEditorBindingSourceIndicatorPosition.Center
         Me.bpeEditRealTime.BitMask = CType(0, Long)
         Me.bpeEditRealTime.EditionBackColor = System.Drawing.Color.Empty
         Me.bpeEditRealTime.EditionForeColor = System.Drawing.Color.Empty
@@ -434,7 +434,7 @@ Partial Class IPSmartVueSceneConfigurator
         Me.epeEditedSceneRegisters.AutoResizePropertyNameInContainer = True
         Me.epeEditedSceneRegisters.AutoSizeEditingControl = False
         Me.epeEditedSceneRegisters.AutoSizePropertyName = False
-        Me.epeEditedSceneRegisters.BindingSourceIndicatorPosition = Braretix.Network.Win.PropertyEditorBindingSourceIndicatorPosition.BeforePropertyName
+        Me.epeEditedSceneRegisters.BindingSourceIndicatorPosition = Braretix.Network.Win.PropertyEditorBindingSourceIndicatorPosition.Center
         Me.epeEditedSceneRegisters.DesignEditingControlsLeftOffset = 88
         Me.epeEditedSceneRegisters.EditingControlWidth = 175
         Me.epeEditedSceneRegisters.EditionBackColor = System.Drawing.Color.Empty
@@ -470,9 +470,9 @@ Partial Class IPSmartVueSceneConfigurator
         '
         Me.tpeSceneLimit.AutoResizePropertyNameInContainer = True
         Me.tpeSceneLimit.AutoSizePropertyName = False
-        Me.tpeSceneLimit.BindingSourceIndicatorPosition = Braretix.Network.Win.PropertyEditorBindingSourceIndicatorPosition.BeforePropertyName
+        Me.tpeSceneLimit.BindingSourceIndicatorPosition = Braretix.Network.Win.PropertyEditorBindingSourceIndicatorPosition.Center
         Me.tpeSceneLimit.DesignEditingControlsLeftOffset = 88
-        Me.tpeSceneLimit.DisplayMode = Braretix.Network.Win.PropertyEditorDisplayMode.ShowBindedObjectAndReadOnly
+        Me.tpeSceneLimit.DisplayMode = Braretix.Network.Win.PropertyEditorDisplayMode.Label
         Me.tpeSceneLimit.EditingControlWidth = 148
         Me.tpeSceneLimit.EditionBackColor = System.Drawing.Color.Empty
         Me.tpeSceneLimit.EditionForeColor = System.Drawing.Color.Empty
@@ -490,7 +490,7 @@ Partial Class IPSmartVueSceneConfigurator
         Me.epeDecimals.AutoResizePropertyNameInContainer = True
         Me.epeDecimals.AutoSizeEditingControl = False
         Me.epeDecimals.AutoSizePropertyName = False
-        Me.epeDecimals.BindingSourceIndicatorPosition = Braretix.Network.Win.PropertyEditorBindingSourceIndicatorPosition.BeforePropertyName
+        Me.epeDecimals.BindingSourceIndicatorPosition = Braretix.Network.Win.PropertyEditorBindingSourceIndicatorPosition.Center
         CustomEnumItem101.AssociatedImage = Nothing
         CustomEnumItem101.CustomName = "Auto"
         CustomEnumItem101.MemberName = "Auto"
@@ -537,7 +537,7 @@ Partial Class IPSmartVueSceneConfigurator
         '
         Me.EnumPropertyEditor4.AutoResizePropertyNameInContainer = True
         Me.EnumPropertyEditor4.AutoSizePropertyName = False
-        Me.EnumPropertyEditor4.BindingSourceIndicatorPosition = Braretix.Network.Win.PropertyEditorBindingSourceIndicatorPosition.BeforePropertyName
+        Me.EnumPropertyEditor4.BindingSourceIndicatorPosition = Braretix.Network.Win.PropertyEditorBindingSourceIndicatorPosition.Center
         CustomEnumItem107.AssociatedImage = Nothing
         CustomEnumItem107.CustomName = "No Timeout"
         CustomEnumItem107.MemberName = "No Timeout"
@@ -697,7 +697,7 @@ Partial Class IPSmartVueSceneConfigurator
         'bpeReverse
         '
         Me.bpeReverse.AutoResizePropertyNameInContainer = True
-        Me.bpeReverse.BindingSourceIndicatorPosition = Braretix.Network.Win.PropertyEditorBindingSourceIndicatorPosition.BeforePropertyName
+        Me.bpeReverse.BindingSourceIndicatorPosition = Braretix.Network.Win.PropertyEditorBindingSourceIndicatorPosition.Center
         Me.bpeReverse.BitMask = CType(0, Long)
         Me.bpeReverse.EditionBackColor = System.Drawing.Color.Empty
         Me.bpeReverse.EditionForeColor = System.Drawing.Color.Empty
@@ -713,7 +713,7 @@ Partial Class IPSmartVueSceneConfigurator
         Me.tpeSceneText.AllowEmptyString = True
         Me.tpeSceneText.AutoResizePropertyNameInContainer = True
         Me.tpeSceneText.AutoSizePropertyName = False
-        Me.tpeSceneText.BindingSourceIndicatorPosition = Braretix.Network.Win.PropertyEditorBindingSourceIndicatorPosition.BeforePropertyName
+        Me.tpeSceneText.BindingSourceIndicatorPosition = Braretix.Network.Win.PropertyEditorBindingSourceIndicatorPosition.Center
         Me.tpeSceneText.CharacterCasing = System.Windows.Forms.CharacterCasing.Upper
         Me.tpeSceneText.DesignEditingControlsLeftOffset = 88
         Me.tpeSceneText.EditingControlWidth = 175
@@ -748,7 +748,7 @@ Partial Class IPSmartVueSceneConfigurator
         'bpeBlinkValue
         '
         Me.bpeBlinkValue.AutoResizePropertyNameInContainer = True
-        Me.bpeBlinkValue.BindingSourceIndicatorPosition = Braretix.Network.Win.PropertyEditorBindingSourceIndicatorPosition.BeforePropertyName
+        Me.bpeBlinkValue.BindingSourceIndicatorPosition = Braretix.Network.Win.PropertyEditorBindingSourceIndicatorPosition.Center
         Me.bpeBlinkValue.BitMask = CType(0, Long)
         Me.bpeBlinkValue.EditionBackColor = System.Drawing.Color.Empty
         Me.bpeBlinkValue.EditionForeColor = System.Drawing.Color.Empty
@@ -762,7 +762,7 @@ Partial Class IPSmartVueSceneConfigurator
         'bpeBlinkText
         '
         Me.bpeBlinkText.AutoResizePropertyNameInContainer = True
-        Me.bpeBlinkText.BindingSourceIndicatorPosition = Braretix.Network.Win.PropertyEditorBindingSourceIndicatorPosition.BeforePropertyName
+        Me.bpeBlinkText.BindingSourceIndicatorPosition = Braretix.Network.Win.PropertyEditorBindingSourceIndicatorPosition.Center
         Me.bpeBlinkText.BitMask = CType(0, Long)
         Me.bpeBlinkText.EditionBackColor = System.Drawing.Color.Empty
         Me.bpeBlinkText.EditionForeColor = System.Drawing.Color.Empty
@@ -779,7 +779,7 @@ Partial Class IPSmartVueSceneConfigurator
         Me.epeConditions.AutoResizePropertyNameInContainer = True
         Me.epeConditions.AutoSizeEditingControl = False
         Me.epeConditions.AutoSizePropertyName = False
-        Me.epeConditions.BindingSourceIndicatorPosition = Braretix.Network.Win.PropertyEditorBindingSourceIndicatorPosition.BeforePropertyName
+        Me.epeConditions.BindingSourceIndicatorPosition = Braretix.Network.Win.PropertyEditorBindingSourceIndicatorPosition.Center
         Me.epeConditions.DesignEditingControlsLeftOffset = 88
         Me.epeConditions.EditingControlWidth = 175
         Me.epeConditions.EditionBackColor = System.Drawing.Color.Empty
@@ -796,7 +796,7 @@ Partial Class IPSmartVueSceneConfigurator
         Me.epeSceneRegisters.AutoResizePropertyNameInContainer = True
         Me.epeSceneRegisters.AutoSizeEditingControl = False
         Me.epeSceneRegisters.AutoSizePropertyName = False
-        Me.epeSceneRegisters.BindingSourceIndicatorPosition = Braretix.Network.Win.PropertyEditorBindingSourceIndicatorPosition.BeforePropertyName
+        Me.epeSceneRegisters.BindingSourceIndicatorPosition = Braretix.Network.Win.PropertyEditorBindingSourceIndicatorPosition.Center
         Me.epeSceneRegisters.DesignEditingControlsLeftOffset = 88
         Me.epeSceneRegisters.EditingControlWidth = 175
         Me.epeSceneRegisters.EditionBackColor = System.Drawing.Color.Empty
@@ -812,9 +812,9 @@ Partial Class IPSmartVueSceneConfigurator
         '
         Me.tpeSceneRegisters.AutoResizePropertyNameInContainer = True
         Me.tpeSceneRegisters.AutoSizePropertyName = False
-        Me.tpeSceneRegisters.BindingSourceIndicatorPosition = Braretix.Network.Win.PropertyEditorBindingSourceIndicatorPosition.BeforePropertyName
+        Me.tpeSceneRegisters.BindingSourceIndicatorPosition = Braretix.Network.Win.PropertyEditorBindingSourceIndicatorPosition.Center
         Me.tpeSceneRegisters.DesignEditingControlsLeftOffset = 88
-        Me.tpeSceneRegisters.DisplayMode = Braretix.Network.Win.PropertyEditorDisplayMode.ShowBindedObjectAndReadWrite
+        Me.tpeSceneRegisters.DisplayMode = Braretix.Network.Win.PropertyEditorDisplayMode.Label
         Me.tpeSceneRegisters.EditionBackColor = System.Drawing.Color.Empty
         Me.tpeSceneRegisters.EditionForeColor = System.Drawing.Color.Empty
         Me.tpeSceneRegisters.InheritObject = False
@@ -841,7 +841,7 @@ Partial Class IPSmartVueSceneConfigurator
         '
         Me.EnumPropertyEditor5.AutoResizePropertyNameInContainer = True
         Me.EnumPropertyEditor5.AutoSizePropertyName = False
-        Me.EnumPropertyEditor5.BindingSourceIndicatorPosition = Braretix.Network.Win.PropertyEditorBindingSourceIndicatorPosition.BeforePropertyName
+        Me.EnumPropertyEditor5.BindingSourceIndicatorPosition = Braretix.Network.Win.PropertyEditorBindingSourceIndicatorPosition.Center
         Call Me.InitializeComponentPart2()
         Call Me.InitializeComponentPart3()
         Call Me.InitializeComponentPart4()
