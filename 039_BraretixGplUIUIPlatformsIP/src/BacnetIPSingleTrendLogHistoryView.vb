@@ -33,9 +33,9 @@ Public Class BacnetIPSingleTrendLogHistoryView
     ''' </summary>
     Protected Overrides Sub PreInitialization()
         Me.Text = "Trend Log  [" + Me.m_TrendLogResource.ObjectName.Value + "]"
-        Me.Icon = TrendLogManager.GetIcon(ActionIcon.Triplogs)
+        Me.Icon = TrendLogManager.GetIcon(ActionIcon.TrenLogLogo)
         Me.UltraStatusBar1.Panels("Message").Text = ""
-        Me.TrendLogManager.ViewMode = TrendLogViewMode.SingleView
+        Me.TrendLogManager.ViewMode = TrendLogViewMode.PointsHistory
         Me.TrendLogManager.GroupName = "TrendLog"
         Me.TrendLogManager.SeriesAxisColorSynchronized = True
         Me.TrendLogManager.DrawSeriesPoint = False
@@ -48,7 +48,7 @@ Public Class BacnetIPSingleTrendLogHistoryView
     ''' Finally even if reading from the device throws.
     ''' </summary>
     Private Sub OnActionRequest(ByVal sender As Object, ByVal e As Events.ActionResquestArgs)
-        If (e.ActionResquest = BackgroundOperation.RibbonButtonGetTriplogs) Then
+        If (e.ActionResquest = BackgroundOperation.ReloadData) Then
             Cursor.Current = Cursors.WaitCursor
             Try
                 ' If the new list is empty, LoadSeriesPoints does nothing, so the previous
@@ -72,7 +72,7 @@ Public Class BacnetIPSingleTrendLogHistoryView
             Select Case TrendLogResource.ObjectType
                 ' Binary and multi-state objects are drawn as lines only. This replaces the
                 ' LineAndPoint style set in CreateSeries.
-                Case ObjectType.ObjectBinaryInput, ObjectType.ObjectBinaryOutput, ObjectType.ObjectBinaryValue, ObjectType.ObjectMultiStateInput, ObjectType.ObjectMultiStateOutput, ObjectType.ObjectMultiStateValue
+                Case ObjectType.BinaryInput, ObjectType.BinaryOutput, ObjectType.BinaryValue, ObjectType.MultiStateInput, ObjectType.MultiStateOutput, ObjectType.MultiStateValue
                     Me.TrendLogManager.Series(0).LineStyle = SeriesLineStyle.Line
                 Case Else
                     Me.TrendLogManager.Series(0).LineStyle = SeriesLineStyle.LineAndPoint

@@ -1316,11 +1316,9 @@ Public Class IPResourceConfigurationManager
 	End Sub
 
 	Private Sub OnConfigureSmartVueScenes(action As DisplayableObjectAction, obj As IDisplayableObject)
-		' The SmartVue configuration form is found by name: it waits in the Pending group with the SmartVue scene configurator.
-		Using configurationForm As Form = CType(Activator.CreateInstance(Type.GetType("Braretix.Gpl.UI.UIPlatforms.IP.IPSmartVueConfiguration", True)), Form)
-			Dim lateBoundForm As Object = configurationForm
-			lateBoundForm.Application = Application
-			lateBoundForm.Resource = CType(CType(obj, DisplayableResource).Resource, ResourceUsageInfo)
+		Using configurationForm As IPSmartVueConfiguration = New IPSmartVueConfiguration()
+			configurationForm.Application = Application
+			configurationForm.Resource = CType(CType(obj, DisplayableResource).Resource, ResourceUsageInfo)
 			configurationForm.ShowDialog()
 		End Using
 	End Sub
