@@ -66,7 +66,7 @@ Partial Public Class IPSmartVueSceneConfigurator
             Case "EditDateTime"
                 AddNewScene(SmartVueSceneType.EditDateTime, SmartVueSceneFunction.EditDateTime)
             Case "AdjustContrast"
-                AddNewScene(SmartVueSceneType.Brightness, SmartVueSceneFunction.EditInternalConfiguration)
+                AddNewScene(SmartVueSceneType.AdjustContrast, SmartVueSceneFunction.EditInternalConfiguration)
             Case "AdjustMotionSensitivity"
                 AddNewScene(SmartVueSceneType.AdjustMotionSensitivity, SmartVueSceneFunction.EditInternalConfiguration)
             Case "AddSubMenu"
