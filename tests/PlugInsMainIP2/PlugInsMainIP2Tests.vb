@@ -28,6 +28,8 @@ Public Class PlugInsMainIP2Tests
             ' Other tests register these plug-ins too: here only the extension manager's loading registers them for IP2.
             registries(0).RemoveAll(Function(e) e.Item1 Is GetType(IP2Platform))
             registries(1).RemoveAll(Function(e) e.Item1 Is GetType(IP2UIPlatform))
+            ' GFX reads its Config folder beside its exe: another test may have given this test domain a program elsewhere.
+            Braretix.Gpl.Model.CustomEnumerations.GeneralEnumerationManager.GeneralEnumerationBaseDirectory = Path.Combine(ProgramRun.Beside(""), "Config")
             Using main As New Forms.Main()
                 main.Show()
                 Application.DoEvents()
