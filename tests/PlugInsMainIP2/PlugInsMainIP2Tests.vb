@@ -68,6 +68,7 @@ Public Class PlugInsMainIP2Tests
                         add.InvokeAction(group)
                     Next
                     treeDisplayer.SetValue(app.UIPlatform, Nothing)
+                    displayer.TreeManager = Nothing ' it never took the tree's icon: disposed with the tree, it would dispose the default one
                 End Using
 
                 For Each resourceType In {GetType(IP2EnOceanDeviceResource), GetType(IP2MBusDeviceResource), GetType(IP2ByteLightGroupResource), GetType(IP2SmartSenseModuleResource), GetType(IP2SmartSenseSimpleConfigurationResource)}
