@@ -28,8 +28,10 @@ Public Class PlugInsMainIP2Tests
             ' Other tests register these plug-ins too: here only the extension manager's loading registers them for IP2.
             registries(0).RemoveAll(Function(e) e.Item1 Is GetType(IP2Platform))
             registries(1).RemoveAll(Function(e) e.Item1 Is GetType(IP2UIPlatform))
-            ' GFX reads its Config folder beside its exe: another test may have given this test domain a program elsewhere.
+            ' GFX reads its Config folder beside its exe: another test may have given this test domain a program elsewhere, and
+            ' the general enumerations read there before are read again.
             Braretix.Gpl.Model.CustomEnumerations.GeneralEnumerationManager.GeneralEnumerationBaseDirectory = Path.Combine(ProgramRun.Beside(""), "Config")
+            GetType(Braretix.Gpl.Model.CustomEnumerations.GeneralEnumerationManager).GetField("_Instance", Flags).SetValue(Nothing, Nothing)
             Using main As New Forms.Main()
                 main.Show()
                 Application.DoEvents()
