@@ -1,0 +1,94 @@
+' Stand-in for an IP2 controller's REST API, which can't be had here: answers on http://127.0.0.1:port/api/rest
+' what GFX asks when it connects (019 ObjectServerCreator, 009's REST v2 services, 034's IP2Platform and RestGfxService):
+' the API versions (open to all), then, with the controller's HTTP basic credentials only (401 otherwise), the v1 sign-in
+' (info), the v2 platform service (whole, by $select, or one field), the installed packages (none) and the GFX service's
+' files read from the files folder. Everything else is 404 Not Found.
+Imports System.Net
+Imports Newtonsoft.Json.Linq
+
+Public Class IP2RestStandInServer
+
+    Private Const RootPath As String = "/api/rest"
+
+    Private ReadOnly m_Device As IP2StandInDevice
+    Private ReadOnly m_Listener As New HttpListener()
+
+    Public Sub New(device As IP2StandInDevice, port As Integer)
+        m_Device = device
+        m_Listener.Prefixes.Add(String.Format("http://127.0.0.1:{0}/", port))
+        m_Listener.Start()
+    End Sub
+
+    ''' <summary>
+    ''' Answers the requests one after another until the process ends.
+    ''' </summary>
+    Public Sub Run()
+        Do
+            Dim context As HttpListenerContext = m_Listener.GetContext()
+            Try
+                Answer(context.Request, context.Response)
+            Catch ex As Exception
+                Console.Error.WriteLine(ex)
+                context.Response.StatusCode = HttpStatusCode.InternalServerError
+            End Try
+            context.Response.Close()
+        Loop
+    End Sub
+
+    Private Sub Answer(request As HttpListenerRequest, response As HttpListenerResponse)
+        Dim path As String = request.Url.AbsolutePath.TrimEnd("/"c)
+        Console.WriteLine("{0} {1}", request.HttpMethod, request.Url.PathAndQuery)
+        If Not path.StartsWith(RootPath, StringComparison.OrdinalIgnoreCase) Then
+            response.StatusCode = HttpStatusCode.NotFound
+            Return
+        End If
+        path = path.Substring(RootPath.Length).Trim("/"c)
+
+        If path.Length = 0 AndAlso request.HttpMethod = "GET" Then
+            WriteJson(response, New JObject(New JProperty("Versions", New JArray(1, 2))))
+            Return
+        End If
+        If Not m_Device.IsSignedIn(request.Headers("Authorization")) Then
+            response.StatusCode = HttpStatusCode.Unauthorized
+            Return
+        End If
+
+        Dim platform As JObject = m_Device.GetPlatform()
+        Select Case True
+            Case request.HttpMethod <> "GET"
+                response.StatusCode = HttpStatusCode.NotFound
+            Case path = "v1/info"
+                response.StatusCode = HttpStatusCode.NoContent ' signed in
+            Case path = "v2/services/platform"
+                Dim selected As String = request.QueryString("$select")
+                If selected IsNot Nothing Then
+                    For Each name As String In platform.Properties().Select(Function(p) p.Name).Except(selected.Split(","c)).ToList()
+                        platform.Remove(name)
+                    Next
+                End If
+                WriteJson(response, platform)
+            Case path.StartsWith("v2/services/platform/") AndAlso platform(path.Substring("v2/services/platform/".Length)) IsNot Nothing
+                WriteJson(response, New JObject(New JProperty("$value", platform(path.Substring("v2/services/platform/".Length)))))
+            Case path = "v2/services/packages"
+                WriteJson(response, New JObject(New JProperty("packages", New JObject())))
+            Case path.StartsWith("v2/services/gfx/files/")
+                Dim file As String = IO.Path.Combine(m_Device.FilesFolder, path.Substring("v2/services/gfx/files/".Length).Replace("//", "/"))
+                If IO.File.Exists(file) Then
+                    Dim data As Byte() = IO.File.ReadAllBytes(file)
+                    response.ContentType = "application/octet-stream"
+                    response.OutputStream.Write(data, 0, data.Length)
+                Else
+                    response.StatusCode = HttpStatusCode.NotFound
+                End If
+            Case Else
+                response.StatusCode = HttpStatusCode.NotFound
+        End Select
+    End Sub
+
+    Private Shared Sub WriteJson(response As HttpListenerResponse, value As JToken)
+        Dim data As Byte() = Text.Encoding.UTF8.GetBytes(value.ToString(Newtonsoft.Json.Formatting.None))
+        response.ContentType = "application/json"
+        response.OutputStream.Write(data, 0, data.Length)
+    End Sub
+
+End Class
