@@ -404,7 +404,7 @@ Namespace Debug.IP
         Private Shared _DebuggerTimeInterval As System.Configuration.ConfigurationProperty = New System.Configuration.ConfigurationProperty("debuggerTimeInterval", GetType(Integer), 1)
 
 
-        <System.Configuration.ConfigurationPropertyAttribute("debuggerTimeInterval")>
+        <System.Configuration.ConfigurationPropertyAttribute("debuggerTimeInterval", DefaultValue:=1.0F)>
         Public Property DebuggerTimeInterval() As Single
             Get
                 Return CSng(MyBase.Item(_DebuggerTimeInterval))
