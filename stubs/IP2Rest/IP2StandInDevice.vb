@@ -14,14 +14,15 @@ Public Class IP2StandInDevice
     Public ReadOnly Property HostId As String = Guid.NewGuid().ToString("N")
 
     ''' <summary>
-    ''' The platform service's resource: the model, the host id and the network settings (its host name).
+    ''' The platform service's resource: the model, the host id and the network settings (its host name, made from
+    ''' the host id, so that each controller has its own).
     ''' </summary>
     Public Function GetPlatform() As JObject
         Return New JObject(
             New JProperty("model-name", "IP2 Controller"),
             New JProperty("model-id", ModelId),
             New JProperty("host-id", HostId),
-            New JProperty("network", New JObject(New JProperty("hostname", Environment.MachineName), New JProperty("interfaces", New JObject()))))
+            New JProperty("network", New JObject(New JProperty("hostname", "ip2-" & HostId.Substring(0, 6)), New JProperty("interfaces", New JObject()))))
     End Function
 
     ''' <summary>
