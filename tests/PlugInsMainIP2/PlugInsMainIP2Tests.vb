@@ -1,3 +1,5 @@
+Imports System.Net
+Imports System.Net.Sockets
 Imports System.Reflection
 Imports System.Windows.Forms
 Imports Braretix.Gpl.Model.Configuration.IP2.ByteLight
@@ -8,6 +10,7 @@ Imports Braretix.Gpl.Model.Configuration.IP2.SmartSense.Default
 Imports Braretix.Gpl.Model.Platforms
 Imports Braretix.Gpl.Model.Platforms.IP2
 Imports Braretix.Gpl.UI
+Imports Braretix.Gpl.UI.Startup
 Imports Braretix.Gpl.UI.UIPlatforms
 Imports Braretix.Gpl.UI.UIPlatforms.Common
 Imports Braretix.Gpl.UI.UIPlatforms.Common.Configuration.ObjectTree
@@ -15,8 +18,12 @@ Imports Braretix.Gpl.UI.UIPlatforms.IP
 Imports Braretix.Gpl.UI.UIPlatforms.IP2
 Imports Braretix.Network.Data
 Imports Braretix.Network.Win.ObjectTree
+Imports Braretix.Plugin
 
-''' <summary>The IP2 plug-ins (006, 026, 031, 037, 023) loaded as GFX (038) loads them, in an IP2 project of its main window.</summary>
+''' <summary>
+''' The IP2 plug-ins (006, 026, 031, 037, 023) loaded as GFX (038) loads them, in the IP2 project of its main window connected over
+''' REST to the IP2 controller stand-in (stubs/IP2Rest).
+''' </summary>
 Public Class PlugInsMainIP2Tests
 
     <Fact>
@@ -24,6 +31,18 @@ Public Class PlugInsMainIP2Tests
         Const Flags As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Instance Or BindingFlags.Static
         Dim registries = {GetType(Platform), GetType(UIPlatform)}.Select(Function(t) CType(t.GetField("_RegisteredExtensionTypes", Flags).GetValue(Nothing), List(Of Tuple(Of Type, Type)))).ToList()
         Dim registered = registries.Select(Function(r) r.ToList()).ToList()
+        Dim listener As New TcpListener(IPAddress.Loopback, 0)
+        listener.Start()
+        Dim port As Integer = CType(listener.LocalEndpoint, IPEndPoint).Port
+        listener.Stop()
+        Dim standIn = Process.Start(New ProcessStartInfo("mono", """" & Path.GetFullPath(Path.Combine(ProgramRun.Beside(""), "..", "..", "..", "stubs", "IP2Rest", "bin", "Debug", "IP2Rest.exe")) & """ --port " & port) With {.UseShellExecute = False, .RedirectStandardOutput = True})
+        standIn.StandardOutput.ReadLine()
+        Dim runtime = GplApplicationRuntimeManager.Instance
+        Dim server As IObjectServer = Nothing
+        Dim starterTypes = CType(GetType(PluginStartupManager).GetField("m_StarterTypes", Flags).GetValue(Nothing), List(Of Type))
+        Dim startersBefore = starterTypes.ToList()
+        Dim connected = GetType(ApplicationRuntimeManager).GetField("ObjectServerConnectedEvent", Flags)
+        Dim windows = connected.GetValue(runtime)
         Try
             ' Other tests register these plug-ins too: here only the extension manager's loading registers them for IP2.
             registries(0).RemoveAll(Function(e) e.Item1 Is GetType(IP2Platform))
@@ -32,22 +51,25 @@ Public Class PlugInsMainIP2Tests
             ' the general enumerations read there before are read again.
             Braretix.Gpl.Model.CustomEnumerations.GeneralEnumerationManager.GeneralEnumerationBaseDirectory = Path.Combine(ProgramRun.Beside(""), "Config")
             GetType(Braretix.Gpl.Model.CustomEnumerations.GeneralEnumerationManager).GetField("_Instance", Flags).SetValue(Nothing, Nothing)
-            Using main As New Forms.Main()
+            starterTypes.Clear()
+            connected.SetValue(runtime, Nothing) ' only the window below hears of the connection
+            GetType(GplApplicationRuntimeManager).GetMethod("OnStartingApplication", Flags).Invoke(runtime, Nothing)
+            Using handler As New RestConnectionHandler(), main As New Forms.Main(), guard As New Timer() With {.Interval = 2000}
+                ' A dialog the connection should not open (model type selector, device not recognized) is closed.
+                AddHandler guard.Tick, Sub() Application.OpenForms.Cast(Of Form)().Where(Function(f) f.Modal).ToList().ForEach(Sub(f) f.Close())
+                guard.Start()
                 main.Show()
                 Application.DoEvents()
                 Dim app = CType(GetType(Forms.Main).GetField("m_MainUI", Flags).GetValue(main), GplApplication)
                 ' GFX reads Extensions\*.dll beside its exe; the tests' folder holds the same plug-in builds.
                 app.ApplicationExtensionManager.RegisterExtensionsFromFolder(ProgramRun.Beside(""), "*.IP2.dll")
                 IP2DeviceTemplateManager.Instance.ReloadTemplates() ' another test may have read them before the plug-ins came
-                ' Under Mono the IP debugger section reads 0 seconds when no config sets it (the IP2 debugger's timer refuses 0).
-                Braretix.Shared.Configuration.ConfigurationTools.GetSection(Of Braretix.Gpl.Model.Debug.IP.IPDebuggerConfigurationSection)().DebuggerTimeInterval = 1
-                ' Only ConnectToDevice gives GFX a platform, after a model-type selector that offers nothing to a Default-model
-                ' controller (the templates hold that model only): an offline IP2 controller's platform is put in as it puts it.
-                GetType(GplApplication).GetField("m_DevicePlatform", Flags).SetValue(app, New IP2Platform(New DynamicDevice(), main))
-                app.CreateNewProject(False)
-                GetType(GplApplication).GetField("m_UIPlatform", Flags).SetValue(app, UIPlatformManager.GetUIPlatform(GetType(IP2Platform), app))
-                app.Toolbox.RefreshToolbox()
-                app.UIPlatform.Initialize()
+                CType(handler, IDirectConnectionHandler).Initialize()
+                For Each entry In {({"txtAddress", "127.0.0.1"}), ({"txtPort", port.ToString()}), ({"txtUsername", "admin"}), ({"txtPassword", "admin"})}
+                    handler.Controls.Find(entry(0), True).Single().Text = entry(1)
+                Next
+                server = handler.Connect(runtime) ' the window connects to the controller and opens its project
+                Assert.IsType(Of IP2Platform)(app.DevicePlatform)
                 ' The tree makes an inactive network policy in a project without one, which the policy's resource mode refuses.
                 app.ProjectManager.Project.ResourceManager.CreateNextResource(GetType(Braretix.Gpl.Model.Configuration.IP2.IP2BacnetNetworkPolicyResource))
 
@@ -78,12 +100,19 @@ Public Class PlugInsMainIP2Tests
                 Next
                 ' The toolbox pane shows the platform's default toolbox, less the blocks the platform does not support.
                 Assert.Contains(app.DevicePlatform.GetDefaultToolbox().Groups.SelectMany(Function(g) g.Elements), Function(e) e.Type Is GetType(Braretix.Gpl.Model.Shapes.Blocks.IP2.SmartSense.IP2SmartSenseModule))
+                app.ConnectToDevice(Nothing, False, False, False)
             End Using
         Finally
             registries(0).Clear()
             registries(0).AddRange(registered(0))
             registries(1).Clear()
             registries(1).AddRange(registered(1))
+            starterTypes.Clear()
+            starterTypes.AddRange(startersBefore)
+            connected.SetValue(runtime, windows)
+            GetType(ApplicationRuntimeManager).GetField("m_PluginStarter", Flags).SetValue(runtime, Nothing)
+            server?.CloseConnection()
+            standIn.Kill()
         End Try
     End Sub
 
