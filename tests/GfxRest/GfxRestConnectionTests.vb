@@ -43,7 +43,7 @@ Public Class GfxRestConnectionTests
                 Loop
             End Using
             GetType(GplApplicationRuntimeManager).GetMethod("OnStartingApplication", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(runtime, Nothing)
-            connected.SetValue(runtime, Nothing) ' only this test's window hears of the connection
+            connected.SetValue(runtime, Nothing) ' only this test's window hears of the connection: earlier tests' windows would ask to save their projects
             Using handler As New RestConnectionHandler(), main As New Forms.Main()
                 main.Show()
                 Application.DoEvents()
