@@ -50,12 +50,26 @@ Public Class GfxRestConnectionTests
                 For Each entry In {({"txtAddress", "127.0.0.1"}), ({"txtPort", port.ToString()}), ({"txtUsername", "admin"}), ({"txtPassword", "admin"})}
                     handler.Controls.Find(entry(0), True).Single().Text = entry(1)
                 Next
+                ' A dialog the window opens instead (e.g. "Select Device" when another GFX process holds this device) is
+                ' closed and named by the test rather than left to hang the run.
+                Dim dialogs As New List(Of String)
+                Dim guard As New Timer() With {.Interval = 3000}
+                AddHandler guard.Tick, Sub()
+                                           For Each dialog In Application.OpenForms.OfType(Of Form)().Where(Function(f) f.Modal).ToList()
+                                               dialogs.Add(dialog.Text)
+                                               dialog.Close()
+                                           Next
+                                       End Sub
+                guard.Start()
                 Dim server = handler.Connect(runtime)
                 Application.DoEvents()
+                guard.Dispose()
                 Dim app = CType(GetType(Forms.Main).GetField("m_MainUI", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(main), GplApplication)
 
+                Assert.Empty(dialogs)
                 Assert.IsType(Of IPPlatform)(app.DevicePlatform)
                 Assert.IsType(Of IPUIPlatform)(app.UIPlatform)
+                app.ConnectToDevice(Nothing, False, False, False) ' the device is left for other GFX processes
                 server.CloseConnection()
             End Using
         Finally
