@@ -84,7 +84,7 @@ namespace Braretix.Emulator.Device.FileSystem
             // Uploaded contents are buffered in the temp folder and handed over by absolute path
             if (Path.IsPathRooted(relativePath) && Path.GetFullPath(relativePath).StartsWith(Path.GetFullPath(Braretix.Emulator.Device.Rest.Helper.Instance.TempFolder) + Path.DirectorySeparatorChar, StringComparison.OrdinalIgnoreCase))
                 return relativePath;
-            var combined = Path.Combine(FilesRootFolder ?? string.Empty, relativePath);
+            var combined = Path.Combine(FilesRootFolder ?? string.Empty, relativePath.TrimStart('/', '\\'));
             var root = Path.GetFullPath(string.IsNullOrEmpty(FilesRootFolder) ? "." : FilesRootFolder)
                 .TrimEnd(Path.DirectorySeparatorChar, Path.AltDirectorySeparatorChar);
             var fullPath = Path.GetFullPath(string.IsNullOrEmpty(combined) ? "." : combined)
