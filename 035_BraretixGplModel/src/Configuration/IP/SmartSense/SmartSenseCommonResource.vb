@@ -18,7 +18,7 @@ Namespace Configuration.IP.SmartSense
     ''' counts configuration revisions, stores compilation output and builds the language and image
     ''' files for the device.
     ''' </summary>
-    <DefaultResourceModeAttribute(ResourceMode.SolidState)>
+    <DefaultResourceModeAttribute(ResourceMode.SolidState Or ResourceMode.InactiveAllowed)>
     <ResourceBlockInfoAttribute(GetType(Braretix.Gpl.Model.Shapes.Blocks.IP.SmartSense.SmartSenseModule))>
     <ObjectXmlReaderAttribute(GetType(SmartSenseCommonResourceXmlReader))>
     <ResourceConfigurationInfoAttribute("SmartSenseCommon")>

@@ -483,9 +483,9 @@ Namespace Model.Configuration.IP.EnOcean
             End If
         End Sub
         Private Function OnQueryEnumMembers(prop As ObjectProperty) As List(Of PropertyEnumMember)
-            ' Returning Nothing means the current device type offers no RepeatTime choices.
+            ' An empty list means the current device type offers no RepeatTime choices (the editor lists what it gets).
             If Me.m_EnumerationValues Is Nothing Then
-                Return Nothing
+                Return New List(Of PropertyEnumMember)
             Else
                 Dim list As New List(Of PropertyEnumMember)
                 For Each value As Double In Me.m_EnumerationValues.Keys
