@@ -12,8 +12,7 @@ Imports Braretix.Network.Win.ObjectTree
 ''' <summary>The IP plug-ins loaded from GFX's Extensions\ (038) joined to an offline IP project in the main window: resource tree and toolbox.</summary>
 Public Class PlugInsMainIPTests
 
-    ''' <remarks>Passes once ResourceMode.All and AddWithOptions (032) let the IP tree's resources be inactive and added, and the tree window runs under Mono (012 icon, 013 volatile read).</remarks>
-    <Fact(Skip:="waits on 032 ResourceMode.All/AddWithOptions, 012 ImageTools.CreateIconFromImage and 013 DelayedLayoutResumeTaskInfo.Cancelled under Mono")>
+    <Fact>
     Public Sub EachIPPlugInGroupAddsItsResourceAndTheSmartSenseBlockIsInTheToolbox()
         GetType(GplApplicationRuntimeManager).GetMethod("RegisterModelParts", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(GplApplicationRuntimeManager.Instance, Nothing)
         Using main As New Forms.Main()
@@ -23,14 +22,14 @@ Public Class PlugInsMainIPTests
             app.ApplicationExtensionManager.RegisterExtensionsFromFolder(Path.GetFullPath(Path.Combine(ProgramRun.Beside(""), "..", "..", "..", "038_BraretixGplUI", "src", "bin", "Debug", "Extensions")), "*.dll")
             IPDeviceTemplateManager.Instance.ReloadTemplates() ' another test may have read the templates before the plug-ins came
             app.CreateNewProject(False)
-            ' A REST controller is its own object server; offline, it has no connection. Of no known model, it is given the Default model type in the selector.
+            ' A REST controller is its own object server; offline, it has no connection. Of no known model, it is given the IP Emulator model type in the selector.
             Dim device As New DynamicDevice()
             GetType(GplApplication).GetField("m_ObjectServer", BindingFlags.Instance Or BindingFlags.NonPublic).SetValue(app, device)
             main.BeginInvoke(New MethodInvoker(
                 Sub()
                     Dim selector = Application.OpenForms.OfType(Of DeviceModelTypeSelector)().Single()
                     Dim models = CType(selector.Controls.Find("cboModels", True).Single(), ComboBox)
-                    models.SelectedIndex = models.Items.Add(IPDeviceTemplateManager.Instance.GetTemplateForModelType("Default"))
+                    models.SelectedItem = IPDeviceTemplateManager.Instance.GetTemplateForModelType("Emulator")
                     CType(selector.Controls.Find("OK_Button", True).Single(), Button).PerformClick()
                 End Sub))
             app.ConnectToDevice(device, True, False, False)

@@ -38,6 +38,8 @@ Namespace Tools
             ' The source is scaled to the requested size and saved as PNG, which is embedded whole
             ' in the icon.
             Using bmp As Bitmap = New Bitmap(img, size)
+                ' Mono's Icon cannot read a PNG-compressed icon: it is made from the bitmap's handle there.
+                If Type.GetType("Mono.Runtime") IsNot Nothing Then Return Icon.FromHandle(bmp.GetHicon())
                 Dim buf() As Byte
                 Using ms As MemoryStream = New MemoryStream
                     bmp.Save(ms, ImageFormat.Png)

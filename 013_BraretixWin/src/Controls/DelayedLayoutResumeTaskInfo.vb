@@ -79,7 +79,7 @@ Namespace Controls
     Public ReadOnly Property Cancelled() As Boolean
       Get
         ' Volatile because Cancel and this read can run on different threads.
-        Return System.Threading.Thread.VolatileRead(Me.m_Cancelled)
+        Return System.Threading.Volatile.Read(Me.m_Cancelled)
       End Get
     End Property
 
@@ -88,7 +88,7 @@ Namespace Controls
     End Sub
 
     Public Sub Cancel()
-      System.Threading.Thread.VolatileWrite(Me.m_Cancelled, True)
+      System.Threading.Volatile.Write(Me.m_Cancelled, True)
     End Sub
   End Class
 End Namespace

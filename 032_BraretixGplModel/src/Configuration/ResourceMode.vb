@@ -160,7 +160,7 @@ Public Enum ResourceMode
     ''' </summary>
     Advanced                        = 1 * 2 ^ 11
     AlarmingClient                  = 2 * 2 ^ 11
-    All                             = 3 * 2 ^ 11
+    All                             = 3 * 2 ^ 11 Or InactiveAllowed
     AllModes                        = 4 * 2 ^ 11
     AllowDeletion                   = 5 * 2 ^ 11
     Application                     = 6 * 2 ^ 11
@@ -216,9 +216,10 @@ Public Enum ResourceMode
 
     ''' <summary>
     ''' The user may add resources of the type (Add and Add With Options in the resource tree). No
-    ''' file settles the value: it takes the next multiple of 2 ^ 11.
+    ''' file settles the value and no resource names it in its mode: it sets no bit, so every
+    ''' resource group offers both add actions, each enabled by the group's own checks.
     ''' </summary>
-    AddWithOptions                  = 56 * 2 ^ 11
+    AddWithOptions                  = 0
 
     ''' <summary>
     ''' Modes the SmartSense resources name. No file settles their values: they take the next

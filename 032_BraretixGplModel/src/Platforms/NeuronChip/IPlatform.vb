@@ -279,7 +279,7 @@ Namespace Platforms.Common.DeviceTemplates
   Public Enum DeviceTemplateType
     Device = 0
     Extension
-    None = 2
+    None = Device
     Bacnet = 3
   End Enum
 
