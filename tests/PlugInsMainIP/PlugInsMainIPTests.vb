@@ -51,6 +51,11 @@ Public Class PlugInsMainIPTests
                             Application.DoEvents()
                             Assert.Single(group.DisplayableObjects.OfType(Of DisplayableResource)())
                         Next
+                        ' 036's own action on the SmartSense root adds a simple configuration (its editor icons ask the tree manager for services).
+                        Dim smartSense = groups.Single(Function(g) g.Actions.GetActionByKey("AddSimple") IsNot Nothing)
+                        smartSense.Actions.GetActionByKey("AddSimple").InvokeAction(smartSense)
+                        Application.DoEvents()
+                        Assert.Single(app.ProjectManager.Project.ResourceManager.GetResources(GetType(Braretix.Gpl.Model.Configuration.IP.SmartSense.Default.SmartSenseSimpleConfigurationResource), True))
                     Catch ex As Exception
                         failure = ex
                     Finally

@@ -11,6 +11,7 @@ Namespace ObjectTree
 Public MustInherit Class DisplayableObjectTreeManager
   Implements IDisplayableObject
   Implements IDisposable
+  Implements IServiceProvider
 
 #Region " CTOR / DTOR "
 
@@ -430,6 +431,13 @@ Public MustInherit Class DisplayableObjectTreeManager
       m_Services.Add(service)
     End If
   End Sub
+
+  ''' <summary>
+  ''' The first registered service of the asked type (the displayer's tool tips, menus...), or Nothing.
+  ''' </summary>
+  Public Function GetService(ByVal serviceType As Type) As Object Implements IServiceProvider.GetService
+    Return m_Services.FirstOrDefault(Function(service) serviceType.IsInstanceOfType(service))
+  End Function
 #End Region
 
 #Region " Multiple selection replication "

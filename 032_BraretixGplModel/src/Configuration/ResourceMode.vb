@@ -228,7 +228,7 @@ Public Enum ResourceMode
     SolidState                      = 57 * 2 ^ 11
     OnlyOne                         = 58 * 2 ^ 11
     ShownInBOM                      = 59 * 2 ^ 11
-    BacnetMstp                      = 60 * 2 ^ 11
+    BacnetMstp                      = 60 * 2 ^ 11 Or InactiveAllowed
     Modbus                          = 61 * 2 ^ 11
 
     ''' <summary>
@@ -245,7 +245,7 @@ Public Enum ResourceMode
     MultiChannel                    = -2 ^ 31 + 5 * 2 ^ 11
     Named                           = -2 ^ 31 + 6 * 2 ^ 11
     Network                         = -2 ^ 31 + 7 * 2 ^ 11
-    Monitor                         = -2 ^ 31 + 8 * 2 ^ 11
+    Monitor                         = -2 ^ 31 + 8 * 2 ^ 11 Or InactiveAllowed
     Unique                          = -2 ^ 31 + 9 * 2 ^ 11
     Use                             = -2 ^ 31 + 10 * 2 ^ 11
     Managed                         = -2 ^ 31 + 11 * 2 ^ 11
