@@ -73,26 +73,24 @@ Public Class PlugInsMainIP2Tests
                 ' The tree makes an inactive network policy in a project without one, which the policy's resource mode refuses.
                 app.ProjectManager.Project.ResourceManager.CreateNextResource(GetType(Braretix.Gpl.Model.Configuration.IP2.IP2BacnetNetworkPolicyResource))
 
-                ' The resource tree as the platform's ShowObjectTree builds it, short of its window; each plug-in group's own add action is run.
+                ' The resource tree as the platform's ShowObjectTree builds it, short of showing its (modal) window; each plug-in group's own
+                ' add action is run.
                 Using tree = CType(GetType(IPUIPlatform).GetMethod("CreateResourceConfigurationManager", Flags).Invoke(app.UIPlatform, Nothing), IPResourceConfigurationManager),
                       displayer = CType(GetType(IPUIPlatform).GetMethod("CreateObjectTreeDisplayer", Flags).Invoke(app.UIPlatform, Nothing), CommonObjectTreeDisplayer)
                     For Each extension In app.UIPlatform.GetPlatformExtensions().OfType(Of IPUIPlatformExtension)()
                         extension.CustomizeResourceTree(tree, app.ProjectManager)
                     Next
-                    Try
-                        displayer.TreeManager = tree
-                    Catch ex As ArgumentException When Type.GetType("Mono.Runtime") IsNot Nothing
-                        ' Mono's Icon does not read the PNG icon the tree's window gets (012 ImageTools); the tree is assigned before.
-                    End Try
+                    displayer.TreeManager = tree
                     Dim treeDisplayer = GetType(UIPlatform).GetProperty("ResourcesTreeDisplayer")
                     treeDisplayer.SetValue(app.UIPlatform, displayer) ' as while the tree's window is open
                     For Each group In Flatten(tree.DisplayableObjects).OfType(Of DisplayableResourceGroup)().Where(Function(g) Not {"RALNEZO.Gpl.Model", "RALNEZO.Gpl.Model.IP", "RALNEZO.Gpl.Model.IP2"}.Contains(g.ResourceType.Assembly.GetName().Name)).ToList()
-                        Dim add = group.Actions.Cast(Of DisplayableObjectAction)().First(Function(a) {DisplayableResourceGroup.AddActionName, "AddSimple"}.Contains(a.Key))
+                        ' 036's own action adds the SmartSense configurations.
+                        Dim add = If(group.Actions.GetActionByKey("AddSimple"), group.Actions.GetActionByKey(DisplayableResourceGroup.AddActionName))
                         Assert.True(add.IsActionValid(group), group.DisplayName)
                         add.InvokeAction(group)
                     Next
                     treeDisplayer.SetValue(app.UIPlatform, Nothing)
-                    displayer.TreeManager = Nothing ' it never took the tree's icon: disposed with the tree, it would dispose the default one
+                    displayer.TreeManager = Nothing ' the tree is disposed once, with its Using
                 End Using
 
                 For Each resourceType In {GetType(IP2EnOceanDeviceResource), GetType(IP2MBusDeviceResource), GetType(IP2ByteLightGroupResource), GetType(IP2SmartSenseModuleResource), GetType(IP2SmartSenseSimpleConfigurationResource)}

@@ -23,7 +23,6 @@ Namespace Configuration.IP2.SmartSense
     ''' </summary>
     <Serializable>
     <PlatformInheritedSurrogate>
-    <DefaultResourceMode(ResourceMode.SolidState Or ResourceMode.InactiveAllowed)>
     <IP2DevicePackageRequirement("com.braretix.dcaf.subnet", "2.3")>
     <PlatformResourceAttribute(GetType(IP2Platform))>
     <ResourceBlockInfo(GetType(IP2SmartSenseModule))>

@@ -32,7 +32,6 @@ Namespace Configuration.IP2.SmartSense
 
     <Serializable()>
     <PlatformInheritedSurrogate()>
-    <DefaultResourceMode(ResourceMode.BacnetIp Or ResourceMode.BacnetMstp Or ResourceMode.Modbus Or ResourceMode.InactiveAllowed)>
     <ResourceBlockInfo(GetType(IP2SmartSenseModule))>
     <PlatformResource(GetType(IP2Platform))>
     <IP2DevicePackageRequirement("com.braretix.dcaf.bacnet")>

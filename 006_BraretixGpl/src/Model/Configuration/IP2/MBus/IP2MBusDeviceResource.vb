@@ -19,7 +19,6 @@ Namespace Model.Configuration.IP2.MBus
 ''' </summary>
 <Serializable>
 <PlatformInheritedSurrogate()>
-<DefaultResourceMode(ResourceMode.Advanced Or ResourceMode.AddWithOptions)>
 <IP2DevicePackageRequirement("com.braretix.dcaf.mbus")>
 <ResourceBlockInfo(GetType(IP2MBusDevice))>
 <PlatformResource(GetType(IP2Platform))>

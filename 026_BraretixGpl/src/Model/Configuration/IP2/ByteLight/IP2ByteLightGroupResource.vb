@@ -25,7 +25,6 @@ Namespace Model.Configuration.IP2.ByteLight
         Platforms.IP2.IP2DevicePackageRequirement("com.braretix.dcaf.bacnet"),
         Platforms.IP2.IP2DevicePackageRequirement("com.braretix.dcaf.atriusnetwork")>
     <Description("Flood Network Group")>
-    <DefaultResourceMode(ResourceMode.BACnetIP1 Or ResourceMode.BACnetMSTP1 Or ResourceMode.MultiChannel Or ResourceMode.AddWithOptions)>
     <ResourceBlockInfo(GetType(Shapes.Blocks.IP2.ByteLight.IP2ByteLightGroup)),
         PlatformResource(GetType(Platforms.IP2.IP2Platform)),
         Braretix.Shared.ObjectRead.Json.ObjectJsonReader(GetType(IP2ByteLightGroupResourceGfxJsonReader)),
