@@ -70,8 +70,6 @@ Public Class PlugInsMainIP2Tests
                 Next
                 server = handler.Connect(runtime) ' the window connects to the controller and opens its project
                 Assert.IsType(Of IP2Platform)(app.DevicePlatform)
-                ' The tree makes an inactive network policy in a project without one, which the policy's resource mode refuses.
-                app.ProjectManager.Project.ResourceManager.CreateNextResource(GetType(Braretix.Gpl.Model.Configuration.IP2.IP2BacnetNetworkPolicyResource))
 
                 ' The resource tree as the platform's ShowObjectTree builds it, short of showing its (modal) window; each plug-in group's own
                 ' add action is run.
@@ -97,7 +95,9 @@ Public Class PlugInsMainIP2Tests
                     Assert.True(app.ProjectManager.Project.ResourceManager.GetResources(resourceType, True).Count = 1, resourceType.Name & " was not added")
                 Next
                 ' The toolbox pane shows the platform's default toolbox, less the blocks the platform does not support.
-                Assert.Contains(app.DevicePlatform.GetDefaultToolbox().Groups.SelectMany(Function(g) g.Elements), Function(e) e.Type Is GetType(Braretix.Gpl.Model.Shapes.Blocks.IP2.SmartSense.IP2SmartSenseModule))
+                Dim toolbox = CType(app.Toolbox.Controls.Find("UltraExplorerBar1", True).Single(), Infragistics.Win.UltraWinExplorerBar.UltraExplorerBar)
+                Assert.Contains(toolbox.Groups.Cast(Of Infragistics.Win.UltraWinExplorerBar.UltraExplorerBarGroup)().SelectMany(Function(g) g.Items.Cast(Of Infragistics.Win.UltraWinExplorerBar.UltraExplorerBarItem)()),
+                                Function(item) CType(item.Tag, Braretix.Gpl.Model.Toolboxes.ToolboxElement).Type Is GetType(Braretix.Gpl.Model.Shapes.Blocks.IP2.SmartSense.IP2SmartSenseModule))
                 app.ConnectToDevice(Nothing, False, False, False)
             End Using
         Finally

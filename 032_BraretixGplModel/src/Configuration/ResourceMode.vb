@@ -28,7 +28,8 @@ Public Enum ResourceMode
     ShowIncomingRelations           = 2 ^ 22
     DesignInstallerDetail           = 2 ^ 23
     DesignInstallerSummary          = 2 ^ 24
-    Equipment                       = 2 ^ 25
+    ' The IP2 resource tree creates its network policy inactive: the mode allows it.
+    Equipment                       = 2 ^ 25 Or InactiveAllowed
     Runtime                         = 2 ^ 26
     SupportTool                     = 2 ^ 27
     Template                        = 2 ^ 28

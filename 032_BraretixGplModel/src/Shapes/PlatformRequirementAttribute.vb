@@ -7,7 +7,7 @@ Namespace Shapes
   ''' asks each attribute of a shape (IsShapeSupported) and lets each one validate the shape before
   ''' a build (VerifyRequirementsForShape).
   ''' </summary>
-  <AttributeUsage(AttributeTargets.Class, AllowMultiple:=True, Inherited:=True)>
+  <AttributeUsage(AttributeTargets.Class, AllowMultiple:=True, Inherited:=False)>
   Public MustInherit Class PlatformRequirementAttribute
     Inherits Attribute
 
@@ -31,7 +31,7 @@ Namespace Shapes
   ''' One named requirement ("Lon", "Bacnet", "Template:HardwareInput"...), optionally with the
   ''' minimum device version that must be met ("3.20").
   ''' </summary>
-  <AttributeUsage(AttributeTargets.Class, AllowMultiple:=True, Inherited:=True)>
+  <AttributeUsage(AttributeTargets.Class, AllowMultiple:=True, Inherited:=False)>
   Public Class SinglePlatformRequirementAttribute
     Inherits PlatformRequirementAttribute
 
@@ -91,7 +91,7 @@ Namespace Shapes
   ''' A group of requirements, each written "Name" or "Name;Version", met when all of them (And) or
   ''' any of them (Or) are met.
   ''' </summary>
-  <AttributeUsage(AttributeTargets.Class, AllowMultiple:=True, Inherited:=True)>
+  <AttributeUsage(AttributeTargets.Class, AllowMultiple:=True, Inherited:=False)>
   Public Class GroupPlatformRequirementAttribute
     Inherits PlatformRequirementAttribute
 

@@ -15,6 +15,7 @@ Namespace Shapes.Blocks
     ''' </summary>
     <Serializable()>
     <ContextualHelp(CH.Middleware.ConstantEnum_N)>
+    <SinglePlatformRequirement("Lon")>
     Public Class GlobalConstantEnum
         Inherits GlobalConstant
         Implements IEnumeratedConstant

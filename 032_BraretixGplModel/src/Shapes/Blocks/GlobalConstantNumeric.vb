@@ -15,6 +15,7 @@ Namespace Shapes.Blocks
     ''' </summary>
     <Serializable()>
     <ContextualHelp(CH.Middleware.ConstantNum_N)>
+    <SinglePlatformRequirement("Lon")>
     Public Class GlobalConstantNumeric
         Inherits GlobalConstant
 

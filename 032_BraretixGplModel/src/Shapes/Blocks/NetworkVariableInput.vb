@@ -8,6 +8,7 @@ Namespace Shapes.Blocks
     ''' HiSel, LowSel, Sum, Avg) each pass through their own Conversion block, while Com Failure,
     ''' Update and the subnet/node id outputs are linked straight through.
     ''' </summary>
+    <SinglePlatformRequirement("Lon")>
     <Serializable(), ContextualHelp(136)> Public Class NetworkVariableInput
         Inherits NetworkVariable
 

@@ -18,6 +18,7 @@ Namespace Shapes.Blocks
     ''' <remarks></remarks>
     <Serializable()> _
     <ContextualHelp(137)> _
+    <SinglePlatformRequirement("Lon")> _
     Public Class NetworkVariableOutput
         Inherits NetworkVariable
 

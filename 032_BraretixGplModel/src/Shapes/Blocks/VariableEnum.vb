@@ -15,6 +15,7 @@ Namespace Shapes.Blocks
     ''' </summary>
     <Serializable()>
     <ContextualHelp(CH.Middleware.VariableEnum_N)>
+    <SinglePlatformRequirement("Lon")>
     Public Class VariableEnum
         Inherits Variable
         Implements IEnumeratedConstant

@@ -15,6 +15,7 @@ Namespace Shapes.Blocks
     ''' </summary>
     <Serializable()>
     <ContextualHelp(CH.Middleware.VariableNum_N)>
+    <SinglePlatformRequirement("Lon")>
     Public Class VariableNumeric
         Inherits Variable
 

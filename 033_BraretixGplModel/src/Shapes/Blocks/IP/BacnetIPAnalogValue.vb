@@ -9,6 +9,7 @@ Namespace Shapes.Blocks.IP
    ''' </summary>
    <Serializable()> _
    <ContextualHelpAttribute(990)> _
+   <SinglePlatformRequirement("IP.Bacnet")> _
    Public Class BacnetIPAnalogValue
 
       Inherits BacnetIPValueObject

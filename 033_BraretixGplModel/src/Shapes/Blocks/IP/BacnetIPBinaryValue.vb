@@ -10,6 +10,7 @@ Namespace Shapes.Blocks.IP
    ''' </summary>
    <Serializable()> _
    <ContextualHelpAttribute(938)> _
+   <SinglePlatformRequirement("IP.Bacnet")> _
    Public Class BacnetIPBinaryValue
 
       Inherits BacnetIPValueObject

@@ -9,6 +9,7 @@ Namespace Shapes.Blocks.IP
    ''' </summary>
    <Serializable()> _
    <ContextualHelpAttribute(622)> _
+   <SinglePlatformRequirement("IP.Bacnet")> _
    Public Class BacnetIPMultiStateValue
 
       Inherits BacnetIPValueObject
