@@ -657,6 +657,12 @@ Public MustInherit Class BcpCommunicationManager
     ''' </summary>
     Public Sub Disconnect()
 
+        ' The reader stops before its stream is closed: a read on the closed stream would end the process.
+        If Me.m_IncomingMessageManager IsNot Nothing Then
+            Me.m_IncomingMessageManager.Stop()
+            Me.m_IncomingMessageManager = Nothing
+        End If
+
         If Me.m_Stream IsNot Nothing Then
             Me.m_Stream.Close(Me.m_DefaultTimeOut)
             Me.m_Stream.Dispose()
@@ -666,11 +672,6 @@ Public MustInherit Class BcpCommunicationManager
         If Me.m_Client IsNot Nothing Then
             Me.m_Client.Close()
             Me.m_Client = Nothing
-        End If
-
-        If Me.m_IncomingMessageManager IsNot Nothing Then
-            Me.m_IncomingMessageManager.Stop()
-            Me.m_IncomingMessageManager = Nothing
         End If
 
         Me.m_ServerInfo = Nothing
