@@ -38,6 +38,12 @@ Namespace Properties
 				' then keeps returning Nothing.
 				If Not m_Members.TryGetValue(memberName, memberInfo) Then
 					Dim reflectionMembers As Reflection.MemberInfo() = m_Type.GetMember(memberName, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.GetField Or Reflection.BindingFlags.GetProperty)
+					' A base type's private member (e.g. the property fields of a BACnet object subclassed by the emulator) is found on that base type.
+					Dim baseType As Type = m_Type.BaseType
+					While reflectionMembers.Length = 0 AndAlso baseType IsNot Nothing
+						reflectionMembers = baseType.GetMember(memberName, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic)
+						baseType = baseType.BaseType
+					End While
 					If reflectionMembers.Length > 0 Then
 						' Only the first match is kept. With overloads or a field and property of
 						' the same name, the one chosen depends on reflection order.

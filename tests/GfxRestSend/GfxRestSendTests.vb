@@ -1,0 +1,86 @@
+Imports System.Net
+Imports System.Net.Sockets
+Imports System.Reflection
+Imports System.Windows.Forms
+Imports Braretix.Gpl.Model.Platforms.IP
+Imports Braretix.Gpl.UI
+Imports Braretix.Gpl.UI.Startup
+Imports Braretix.Plugin
+
+''' <summary>
+''' GFX's main window (038) connected over REST to the device emulator (017) sends its IP project's compiled code
+''' (033) to the device; the emulator holds it as its program file.
+''' </summary>
+Public Class GfxRestSendTests
+
+    <Fact>
+    Public Sub SendToDeviceWritesTheProgramIntoTheEmulator()
+        Dim listener As New TcpListener(IPAddress.Loopback, 0)
+        listener.Start()
+        Dim port As Integer = CType(listener.LocalEndpoint, IPEndPoint).Port
+        listener.Stop()
+        Dim exe = ProgramRun.Beside("BraretixEmulatorDeviceRunner.exe")
+        Dim emulator = Process.Start(New ProcessStartInfo("mono", """" & exe & """ -m Emulator -a 127.0.0.1 -p " & port) With {
+            .UseShellExecute = False, .RedirectStandardInput = True, .WorkingDirectory = Path.GetDirectoryName(exe)})
+        Dim runtime = GplApplicationRuntimeManager.Instance
+        Dim starterTypes = CType(GetType(PluginStartupManager).GetField("m_StarterTypes", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing), List(Of Type))
+        Dim startersBefore = starterTypes.ToList()
+        starterTypes.Clear()
+        Dim connected = GetType(ApplicationRuntimeManager).GetField("ObjectServerConnectedEvent", BindingFlags.NonPublic Or BindingFlags.Instance)
+        Dim windows = connected.GetValue(runtime)
+        Dim url = "http://127.0.0.1:" & port & "/api/rest"
+        Try
+            Using client As New WebClient()
+                Dim until = DateTime.Now.AddSeconds(60)
+                Do
+                    Try
+                        client.DownloadString(url)
+                        Exit Do
+                    Catch ex As WebException When ex.Response Is Nothing AndAlso DateTime.Now < until
+                        Threading.Thread.Sleep(500)
+                    End Try
+                Loop
+            End Using
+            GetType(GplApplicationRuntimeManager).GetMethod("OnStartingApplication", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(runtime, Nothing)
+            connected.SetValue(runtime, Nothing) ' only this test's window hears of the connection
+            Using handler As New RestConnectionHandler(), main As New Forms.Main(), guard As New Timer() With {.Interval = 3000}
+                ' A dialog the window opens (a prompt, an error message) is closed and named so the test fails instead of hanging.
+                Dim dialogs As New List(Of String)
+                AddHandler guard.Tick, Sub()
+                                           For Each dialog In Application.OpenForms.OfType(Of Form)().Where(Function(f) f.Modal).ToList()
+                                               dialogs.Add(dialog.Text)
+                                               dialog.Close()
+                                           Next
+                                       End Sub
+                guard.Start()
+                main.Show()
+                Application.DoEvents()
+                For Each entry In {({"txtAddress", "127.0.0.1"}), ({"txtPort", port.ToString()}), ({"txtUsername", "admin"}), ({"txtPassword", "admin"})}
+                    handler.Controls.Find(entry(0), True).Single().Text = entry(1)
+                Next
+                Dim server = handler.Connect(runtime)
+                Application.DoEvents()
+                Dim app = CType(GetType(Forms.Main).GetField("m_MainUI", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(main), GplApplication)
+                Assert.IsType(Of IPPlatform)(app.DevicePlatform)
+
+                Dim sent = app.CompileProject(True, True, True)
+                Application.DoEvents()
+
+                Assert.Empty(dialogs)
+                Assert.True(sent, String.Join(Environment.NewLine, app.DevicePlatform.Compiler.Output.Errors.Select(Function(e) e.ToString())))
+                Using client As New WebClient() With {.Credentials = New NetworkCredential("admin", "admin")}
+                    Assert.NotEmpty(client.DownloadData(url & "/v1/files/bacnet/configuration/programs/program1.bin"))
+                End Using
+                app.ConnectToDevice(Nothing, False, False, False) ' the device is left for other GFX processes
+                server.CloseConnection()
+            End Using
+        Finally
+            starterTypes.Clear()
+            starterTypes.AddRange(startersBefore)
+            connected.SetValue(runtime, windows)
+            GetType(ApplicationRuntimeManager).GetField("m_PluginStarter", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(runtime, Nothing)
+            emulator.Kill()
+        End Try
+    End Sub
+
+End Class
