@@ -267,7 +267,7 @@ namespace Braretix.Emulator.Device.FileSystem
                 var relativePath =
                     file.Remove(0,
                         extractionFolder.Length)
-                        .Trim('\\');
+                        .Trim('\\', '/');
 
                 // Get the destination file.
                 var destination = Path.Combine(FilesRootFolder, relativePath);

@@ -42,7 +42,6 @@ Namespace Compilation.IP
         configSynchroniser.AnalyzeConfiguration()
         configSynchroniser.UpdateDevice()
         configSynchroniser.UpdateDeviceProgram()
-
       Finally
         ' If RestartProgram itself throws, that exception replaces any earlier one from the Try
         ' block.
