@@ -42,6 +42,7 @@ Namespace Compilation.IP
         configSynchroniser.AnalyzeConfiguration()
         configSynchroniser.UpdateDevice()
         configSynchroniser.UpdateDeviceProgram()
+
       Finally
         ' If RestartProgram itself throws, that exception replaces any earlier one from the Try
         ' block.
