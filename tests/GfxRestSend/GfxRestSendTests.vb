@@ -9,7 +9,7 @@ Imports Braretix.Plugin
 
 ''' <summary>
 ''' GFX's main window (038) connected over REST to the device emulator (017) sends its IP project's compiled code
-''' (033) to the device; the emulator holds it as its program file.
+''' (033) to the device; the emulator holds it as the program file its stack engine loads.
 ''' </summary>
 Public Class GfxRestSendTests
 
@@ -62,14 +62,26 @@ Public Class GfxRestSendTests
                 Application.DoEvents()
                 Dim app = CType(GetType(Forms.Main).GetField("m_MainUI", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(main), GplApplication)
                 Assert.IsType(Of IPPlatform)(app.DevicePlatform)
+                ' The program: a constant into an analog value object.
+                Dim sheet = app.ProjectManager.Project.Documents.OfType(Of Braretix.Gpl.Model.DrawingDocument)().First()
+                Dim constant As New Braretix.Gpl.Model.Shapes.Blocks.InternalConstantNumeric(21.5)
+                Dim analogValue As New Braretix.Gpl.Model.Shapes.Blocks.IP.BacnetIPAnalogValue()
+                sheet.Shapes.Add(constant)
+                sheet.Shapes.Add(analogValue)
+                Braretix.Gpl.Model.Shapes.Blocks.Block.CreateLink(constant.OutputPorts(0), analogValue.InputPorts("Input"))
 
-                Dim sent = app.CompileProject(True, True, True)
-                Application.DoEvents()
-
-                Assert.Empty(dialogs)
-                Assert.True(sent, String.Join(Environment.NewLine, app.DevicePlatform.Compiler.Output.Errors.Select(Function(e) e.ToString())))
                 Using client As New WebClient() With {.Credentials = New NetworkCredential("admin", "admin")}
-                    Assert.NotEmpty(client.DownloadData(url & "/v1/files/bacnet/configuration/programs/program1.bin"))
+                    Try
+                        client.UploadData(url & "/v1/files/bacnet/configuration/programs/program1.bin", "DELETE", New Byte() {}) ' an earlier run's program
+                    Catch ex As WebException
+                    End Try
+                    Dim sent = app.CompileProject(True, True, True)
+                    Application.DoEvents()
+
+                    Assert.Empty(dialogs)
+                    Assert.True(sent, String.Join(Environment.NewLine, app.DevicePlatform.Compiler.Output.Errors.Select(Function(e) e.ToString())))
+                    Dim program = client.DownloadData(url & "/v1/files/bacnet/configuration/programs/program1.bin")
+                    Assert.Contains(BitConverter.ToString(BitConverter.GetBytes(21.5F)), BitConverter.ToString(program)) ' the constant's push
                 End Using
                 app.ConnectToDevice(Nothing, False, False, False) ' the device is left for other GFX processes
                 server.CloseConnection()
@@ -81,6 +93,13 @@ Public Class GfxRestSendTests
             GetType(ApplicationRuntimeManager).GetField("m_PluginStarter", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(runtime, Nothing)
             emulator.Kill()
         End Try
+    End Sub
+
+    <Fact>
+    Public Sub AnIPResourceFileIsWrittenUnderItsConfigurationElement()
+        ' The resource files sent with the program: the XML attribute provider's collection takes XML attributes only.
+        Dim attributes = New Braretix.Gpl.Model.Configuration.IP.IPResourceXmlAttributeProvider().ProvideTypeAttributes(GetType(Braretix.Gpl.Model.Configuration.IP.BacnetIPAnalogValueResource))
+        Assert.Equal("Configuration", CType(attributes.GetAttribute(GetType(Braretix.Shared.Properties.DefaultXmlElementPathAttribute)), Braretix.Shared.Properties.DefaultXmlElementPathAttribute).Path)
     End Sub
 
 End Class

@@ -6,6 +6,7 @@ Namespace Properties
 	<AttributeUsage(AttributeTargets.Class, AllowMultiple:=False)> _
 	Public NotInheritable Class DefaultXmlElementPathAttribute
 		Inherits Attribute
+		Implements IXmlAttribute
 
 		''' <summary>
 		''' Stored unchanged, with no check that the path is non-empty or well formed.

@@ -5,7 +5,7 @@ Namespace Properties
     ''' </summary>
     ''' <remarks></remarks>
     <AttributeUsage(AttributeTargets.Property Or AttributeTargets.Field Or AttributeTargets.Class, AllowMultiple:=False)> _
-    Public NotInheritable Class XmlElementNameAttribute : Inherits Attribute
+    Public NotInheritable Class XmlElementNameAttribute : Inherits Attribute : Implements IXmlAttribute
 
 #Region " Private Members "
 

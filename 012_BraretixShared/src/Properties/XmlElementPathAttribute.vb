@@ -5,7 +5,7 @@ Namespace Properties
     ''' </summary>
     ''' <remarks></remarks>
     <AttributeUsage(AttributeTargets.Property Or AttributeTargets.Field, AllowMultiple:=False)> _
-    Public NotInheritable Class XmlElementPathAttribute : Inherits Attribute
+    Public NotInheritable Class XmlElementPathAttribute : Inherits Attribute : Implements IXmlAttribute
 
 #Region " Private Members "
 

@@ -5,7 +5,7 @@ Namespace Properties
     ''' </summary>
     ''' <remarks></remarks>
     <AttributeUsage(AttributeTargets.Property Or AttributeTargets.Field, AllowMultiple:=False)> _
-    Public NotInheritable Class XmlRepresentationAttribute : Inherits Attribute
+    Public NotInheritable Class XmlRepresentationAttribute : Inherits Attribute : Implements IXmlAttribute
 
 #Region " Private Members "
 

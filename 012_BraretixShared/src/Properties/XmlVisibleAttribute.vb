@@ -5,7 +5,7 @@ Namespace Properties
     ''' </summary>
     ''' <remarks></remarks>
     <AttributeUsage(AttributeTargets.Property Or AttributeTargets.Field, AllowMultiple:=False)> _
-    Public NotInheritable Class XmlVisibleAttribute : Inherits Attribute : Implements IBooleanAttribute
+    Public NotInheritable Class XmlVisibleAttribute : Inherits Attribute : Implements IBooleanAttribute, IXmlAttribute
 
 #Region " Private Members "
 
