@@ -12,6 +12,13 @@ Imports Braretix.Network.Win.ObjectTree
 ''' <summary>The IP plug-ins loaded from GFX's Extensions\ (038) joined to an offline IP project in the main window: resource tree and toolbox.</summary>
 Public Class PlugInsMainIPTests
 
+    Public Sub New()
+        ' The SmartSense resources read GFX's general enumerations from the Config folder beside the program: another test may
+        ' have given this test domain a program elsewhere, and the enumerations read there are read again.
+        Braretix.Gpl.Model.CustomEnumerations.GeneralEnumerationManager.GeneralEnumerationBaseDirectory = Path.Combine(ProgramRun.Beside(""), "Config")
+        GetType(Braretix.Gpl.Model.CustomEnumerations.GeneralEnumerationManager).GetField("_Instance", BindingFlags.NonPublic Or BindingFlags.Static).SetValue(Nothing, Nothing)
+    End Sub
+
     <Fact>
     Public Sub EachIPPlugInGroupAddsItsResourceAndTheSmartSenseBlockIsInTheToolbox()
         GetType(GplApplicationRuntimeManager).GetMethod("RegisterModelParts", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(GplApplicationRuntimeManager.Instance, Nothing)
