@@ -48,17 +48,27 @@ Namespace Runtime
       Return result
     End Function
 
+    ''' <summary>
+    ''' A folder whose process has exited, or whose id a later process took (another start time), is no running instance.
+    ''' </summary>
     Private Shared Function IsRunning(ByVal processId As Integer) As Boolean
       Try
-        Return Not Process.GetProcessById(processId).HasExited
+        Dim instanceProcess As Process = Process.GetProcessById(processId)
+        Dim startTimeFile As String = GetAttributeFile(StartTimeName, processId)
+        Return Not instanceProcess.HasExited AndAlso (Not System.IO.File.Exists(startTimeFile) OrElse System.IO.File.ReadAllText(startTimeFile) = instanceProcess.StartTime.Ticks.ToString())
       Catch ex As ArgumentException
+        Return False
+      Catch ex As InvalidOperationException
         Return False
       End Try
     End Function
 
+    Private Const StartTimeName As String = "startTime"
+
     Public Sub SetInstanceAttribute(ByVal name As String, ByVal value As String)
       Dim file As String = GetAttributeFile(name, Process.GetCurrentProcess().Id)
       Directory.CreateDirectory(Path.GetDirectoryName(file))
+      System.IO.File.WriteAllText(GetAttributeFile(StartTimeName, Process.GetCurrentProcess().Id), Process.GetCurrentProcess().StartTime.Ticks.ToString())
       System.IO.File.WriteAllText(file, value)
     End Sub
 
