@@ -5,11 +5,13 @@ Imports System.Windows.Forms
 Imports Braretix.Gpl.Model.Platforms.IP
 Imports Braretix.Gpl.UI
 Imports Braretix.Gpl.UI.Startup
+Imports Braretix.Gpl.UI.UIPlatforms.IP
 Imports Braretix.Plugin
 
 ''' <summary>
-''' GFX's main window (038) connected over REST to the device emulator (017) sends its IP project's compiled code
-''' (033) to the device; the emulator holds it as the program file its stack engine loads.
+''' GFX's main window (038) connected over REST to the device emulator (017): the emulator's IP device gets its IP platform
+''' and 039's UI platform, and GFX sends its IP project's compiled code (033) to the device; the emulator holds it as the
+''' program file its stack engine loads.
 ''' </summary>
 Public Class GfxRestSendTests
 
@@ -62,6 +64,7 @@ Public Class GfxRestSendTests
                 Application.DoEvents()
                 Dim app = CType(GetType(Forms.Main).GetField("m_MainUI", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(main), GplApplication)
                 Assert.IsType(Of IPPlatform)(app.DevicePlatform)
+                Assert.IsType(Of IPUIPlatform)(app.UIPlatform)
                 ' The program: a constant into an analog value object.
                 Dim sheet = app.ProjectManager.Project.Documents.OfType(Of Braretix.Gpl.Model.DrawingDocument)().First()
                 Dim constant As New Braretix.Gpl.Model.Shapes.Blocks.InternalConstantNumeric(21.5)

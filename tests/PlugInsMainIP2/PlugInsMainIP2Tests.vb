@@ -70,6 +70,7 @@ Public Class PlugInsMainIP2Tests
                 Next
                 server = handler.Connect(runtime) ' the window connects to the controller and opens its project
                 Assert.IsType(Of IP2Platform)(app.DevicePlatform)
+                Assert.IsType(Of IP2UIPlatform)(app.UIPlatform)
 
                 ' The resource tree as the platform's ShowObjectTree builds it, short of showing its (modal) window; each plug-in group's own
                 ' add action is run.
