@@ -1,10 +1,12 @@
 ' Stand-in for a BCP server (a Niagara AX station or gateway), which can't be had here: answers the BCP v3
 ' frames the client writes (24-byte header: sequence number, total length, request flag; then the payload:
 ' service class, service, members encoded by 028's BcpEncoder) for the Database services the client opens a
-' session with: session settings, challenge and digest authentication, server and user info, network tree,
+' session with: session settings, challenge and digest authentication (an enabled user's), server and user info, network tree,
 ' node info (a LON station's tree: its devices with their LON attributes), device state, database object value (a node's Slot elements), device property read, station file list, read, write and delete; and the BACnet field bus services ReadProperty, WriteProperty,
 ' ReadPropertyMultiple, AtomicReadFile and AtomicWriteFile (stream access) on the station's devices, whose program
-' objects carry out the program changes written to them. Other field bus services are answered ServiceNotImplemented.
+' objects carry out the program changes written to them, and ConfirmedPrivateTransfer from the device's private services.
+' A field bus request before login, or a write from a user who may not write, gets the device's BACnet error. Other
+' field bus services are answered ServiceNotImplemented.
 Imports System.Net
 Imports System.Net.Sockets
 Imports System.Security.Cryptography
@@ -27,6 +29,7 @@ Public Class BcpStandInServer
     Private Const ReadPropertyMultipleService As Integer = 14
     Private Const AtomicReadFileService As Integer = 6
     Private Const AtomicWriteFileService As Integer = 7
+    Private Const ConfirmedPrivateTransferService As Integer = 18
 
     Private ReadOnly m_Station As BcpStation
     Private ReadOnly m_Listener As TcpListener
@@ -107,15 +110,25 @@ Public Class BcpStandInServer
         Dim members(payload.Length - 9) As Byte
         Array.Copy(payload, 8, members, 0, members.Length)
 
-        If serviceClass = BcpServiceClass.FieldBus AndAlso session.UserName IsNot Nothing Then
+        ' A BACnet field bus request carries 0 after its service class, a LON one 1.
+        If serviceClass = BcpServiceClass.FieldBus AndAlso service = 0 Then
             Dim fieldBusService As Integer = BinaryConverter.ToInt32(payload, 12, Endianness.BigEndian)
             Dim fieldBusMembers(payload.Length - 17) As Byte
             Array.Copy(payload, 16, fieldBusMembers, 0, fieldBusMembers.Length)
+            ' Before login, and for a write from a user who may not write, the device's BACnet error.
+            Dim refused As ErrorCode? = If(session.UserName Is Nothing, ErrorCode.PasswordFailure, If((fieldBusService = WritePropertyService OrElse fieldBusService = AtomicWriteFileService) AndAlso Not Users(session).CanWrite, ErrorCode.WriteAccessDenied, CType(Nothing, ErrorCode?)))
+            If refused.HasValue Then
+                Dim request As FieldBusAddress = Decode(Of FieldBusAddress)(fieldBusMembers)
+                Return FieldBusAnswer(PduType.Error, fieldBusService, New FieldBusErrorResponse With {
+                    .NetworkNumber = request.NetworkNumber, .MacAddress = request.MacAddress,
+                    .ErrorClass = If(refused.Value = ErrorCode.PasswordFailure, ErrorClass.Security, ErrorClass.Property), .ErrorCode = refused.Value})
+            End If
             If fieldBusService = ReadPropertyService Then Return AnswerReadProperty(Decode(Of ReadPropertyRequest)(fieldBusMembers))
-            If fieldBusService = WritePropertyService AndAlso Users(session).CanWrite Then Return AnswerWriteProperty(Decode(Of WritePropertyRequest)(fieldBusMembers))
+            If fieldBusService = WritePropertyService Then Return AnswerWriteProperty(Decode(Of WritePropertyRequest)(fieldBusMembers))
             If fieldBusService = ReadPropertyMultipleService Then Return AnswerReadPropertyMultiple(Decode(Of ReadPropertyMultipleRequest)(fieldBusMembers))
             If fieldBusService = AtomicReadFileService Then Return AnswerAtomicReadFile(Decode(Of AtomicReadFileRequest)(fieldBusMembers))
-            If fieldBusService = AtomicWriteFileService AndAlso Users(session).CanWrite Then Return AnswerAtomicWriteFile(Decode(Of AtomicWriteFileRequest)(fieldBusMembers))
+            If fieldBusService = AtomicWriteFileService Then Return AnswerAtomicWriteFile(Decode(Of AtomicWriteFileRequest)(fieldBusMembers))
+            If fieldBusService = ConfirmedPrivateTransferService Then Return AnswerConfirmedPrivateTransfer(Decode(Of ConfirmedPrivateTransferRequest)(fieldBusMembers))
         End If
 
         Dim response As Object
@@ -283,6 +296,40 @@ Public Class BcpStandInServer
     End Function
 
     ''' <summary>
+    ''' ConfirmedPrivateTransfer: the result block of the device's PrivateService element of that service number (hex; the
+    ''' client reads it as an ASN.1 octet string); a device without it answers as a device without that private service
+    ''' does, with a Services / ServiceRequestDenied error.
+    ''' </summary>
+    Private Function AnswerConfirmedPrivateTransfer(request As ConfirmedPrivateTransferRequest) As Byte()
+        Dim device As XElement = FindDevice(request.NetworkNumber, request.MacAddress)
+        Dim service As XElement = device?.Elements("PrivateService").FirstOrDefault(Function(x) CInt(x.Attribute("number")) = request.ServiceNumber)
+        If service Is Nothing Then
+            Return FieldBusAnswer(PduType.Error, ConfirmedPrivateTransferService, New PrivateTransferError With {
+                .NetworkNumber = request.NetworkNumber, .MacAddress = request.MacAddress,
+                .ErrorClass = If(device Is Nothing, ErrorClass.Device, ErrorClass.Services), .ErrorCode = If(device Is Nothing, ErrorCode.UnknownDevice, ErrorCode.ServiceRequestDenied),
+                .VendorIdentifier = request.VendorIdentifier, .ServiceNumber = request.ServiceNumber, .ErrorParameters = Asn.AsnEncoder.Encode(New Byte() {})})
+        End If
+        Return FieldBusAnswer(PduType.ComplexAck, ConfirmedPrivateTransferService, New ConfirmedPrivateTransferSuccessResponse With {
+            .NetworkNumber = request.NetworkNumber, .MacAddress = request.MacAddress, .VendorIdentifier = request.VendorIdentifier,
+            .ServiceNumber = request.ServiceNumber, .ResultBlock = Asn.AsnEncoder.Encode(FromHex(CStr(service.Attribute("value"))))})
+    End Function
+
+    ''' <summary>008's ConfirmedPrivateTransferErrorResponse as it travels: its error parameters are ASN.1 bytes.</summary>
+    Private Class PrivateTransferError
+        Inherits FieldBusErrorResponse
+        <BcpMember(4)> Public VendorIdentifier As VendorIdentifier
+        <BcpMember(5)> Public ServiceNumber As Integer
+        <BcpMember(6)> Public ErrorParameters As Byte()
+    End Class
+
+    ''' <summary>The members every confirmed BACnet field bus request starts with.</summary>
+    Private Class FieldBusAddress
+        <BcpMember(0)> Public NetworkTimeOut As Integer
+        <BcpMember(1)> Public NetworkNumber As Integer
+        <BcpMember(2)> Public MacAddress As Byte()
+    End Class
+
+    ''' <summary>
     ''' AtomicReadFile, stream access: up to Count bytes from StartPosition of the device's File object
     ''' (a DeviceFile element of the station file); end of file when they reach its end.
     ''' </summary>
@@ -435,7 +482,7 @@ Public Class BcpStandInServer
                     expected = Convert.ToBase64String(md5Hash.ComputeHash(System.Text.Encoding.UTF8.GetBytes(request.Username & ":" & CStr(user.Attribute("password")) & ":" & session.Challenge)))
                 End Using
                 session.Challenge = Nothing
-                If request.Digest <> expected Then Return Failure(DatabaseResponseCode.InvalidSessionCode)
+                If request.Digest <> expected OrElse CStr(user.Attribute("enabled")) = "false" Then Return Failure(DatabaseResponseCode.InvalidSessionCode)
                 session.UserName = request.Username
                 Return New DatabaseSuccessResponse()
 
@@ -491,11 +538,11 @@ Public Class BcpStandInServer
                     .LocalDeviceHandle = LocalDeviceHandle(network)}
 
             Case DatabaseServiceType.GetDeviceState
-                ' Every device of the station answers: the database sees it online.
+                ' Online unless the station file says online="false".
                 Dim request As GetDeviceStateRequest = Decode(Of GetDeviceStateRequest)(members)
                 Dim device As XElement = m_Station.FindNode(request.DeviceHandle)
                 If device Is Nothing OrElse device.Name <> "Dev" Then Return Failure(DatabaseResponseCode.InvalidDeviceHandle)
-                Return New GetDeviceStateSuccessResponse With {.State = DatabaseDeviceState.Online}
+                Return New GetDeviceStateSuccessResponse With {.State = If(CStr(device.Attribute("online")) = "false", DatabaseDeviceState.Offline, DatabaseDeviceState.Online)}
 
             Case DatabaseServiceType.GetObjectValue
                 ' A value of the database below a node (a device's "BcpParameters/<name>"): its Slot element, empty when it has none.

@@ -1,13 +1,15 @@
 ' Stand-in for a BCP server (a Niagara AX station or gateway), which can't be had here: the station it serves,
 ' loaded from an XML file:
 '   <BcpStation name="StandInStation" version="3.8.41" systemHandle="h:1" serviceHandle="h:2" fieldBuses="Bacnet">
-'     <User name="admin" password="admin" fullName="Administrator" enabled="true" enableWrite="true"/>
+'     <User name="admin" password="admin" fullName="Administrator" enabled="true" enableWrite="true"/>  (enabled="false": refused)
 '     <File name="h:12\config.txt" value="0102"/>         (station files by full path, hex)
 '     <Tree>                                                (the network tree, as GetNetworkTree returns it)
 '       <Net n="BACnet" h="h:10" ldid="1000"> <Fol n="Floor 1" h="h:11"> <Dev n="AHU1" h="h:12" s="0" did="1001" bnet="1" mac="0A" ...>
+'                                                                        (online="false": GetDeviceState says offline)
 '         <Prop object="8" instance="1001" id="77" value="75050041485531"/> (BACnet property values, ASN.1 hex; index="n" for one array element)
 '         <DeviceFile instance="1" value="4C4F47"/>                        (a File object's content, hex)
 '         <DeviceFile instance="0" value="" size="24884"/>                 (size: padded with 0xFF to that length)
+'         <PrivateService number="27" value="01"/>                         (a ConfirmedPrivateTransfer's result, hex)
 '       </Dev> </Fol> </Net>
 '     </Tree>
 '   </BcpStation>
