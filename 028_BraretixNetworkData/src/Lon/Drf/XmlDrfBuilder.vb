@@ -95,7 +95,7 @@ Namespace Lon.Drf
 
     Private Sub Build(ByVal fileScope As FileScope, ByVal programId As ProgramIdInfo)
       ' Full path of the output file
-      Dim outputFileName As String = XmlCatalog.GetFileNameFromProgramID(fileScope, programId, XmlDrfFileNameStyle.DrfSetName, True)
+      Dim outputFileName As String = XmlCatalog.GetFileNameFromProgramID(fileScope, programId, OutputFileNameStyle, True)
       Dim outputFilePath As String = IO.Path.Combine(m_OutputDirectory, outputFileName)
       ' Don't rebuild if the file already exists
       If IO.File.Exists(outputFilePath) = True AndAlso (Not ShouldRebuid(outputFilePath, fileScope, programId)) Then Exit Sub
