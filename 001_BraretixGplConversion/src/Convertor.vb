@@ -23,9 +23,9 @@ Public NotInheritable Class Convertor
 
     Public Shared Function GetOutputFileName(inputName As String, ByVal outputName As String, target As MeasurementSystem) As String
         If String.IsNullOrEmpty(outputName) Then
-            ' The target's name goes before the extension. For example, C:\p\site.gfx with target
-            ' T gives C:\p\siteT.gfx.
-            outputName = String.Format("{0}\{1}{2}{3}", IO.Path.GetDirectoryName(inputName), IO.Path.GetFileNameWithoutExtension(inputName), target.ToString(), IO.Path.GetExtension(inputName))
+            ' The target's name goes before the extension, in the input's folder. For example,
+            ' C:\p\site.gfx with target T gives C:\p\siteT.gfx.
+            outputName = IO.Path.Combine(IO.Path.GetDirectoryName(inputName), String.Format("{0}{1}{2}", IO.Path.GetFileNameWithoutExtension(inputName), target.ToString(), IO.Path.GetExtension(inputName)))
 
         End If
         Return outputName
