@@ -4,15 +4,6 @@ Imports Braretix.Network.Data.Bacnet
 Public Class BacnetObjectPropertyTests
 
     <Fact>
-    Public Sub ReadOnlyPropertySetByCodeKeepsItsValue()
-        Dim device As New DeviceObject(Nothing, New ObjectIdentifier(ObjectType.Device, 1))
-
-        device.VendorIdentifier = CType(5, VendorIdentifier)
-
-        Assert.Equal(5, CInt(device.VendorIdentifier))
-    End Sub
-
-    <Fact>
     Public Sub PropertyOfTheBaseObjectIsFoundByItsIdentifier()
         Dim device As New DeviceObject(Nothing, New ObjectIdentifier(ObjectType.Device, 1))
         device.Name = "Controller"

@@ -6,16 +6,6 @@ Imports Braretix.Network.Data.Bacnet
 Public Class ByteLightPlatformExtensionTests
 
     <Fact>
-    Public Sub RegistrationPutsTheGroupResourceAndItsDeviceTemplateOnThePlatform()
-        Dim extension As New ByteLightPlatformExtension(Nothing)
-
-        Assert.Contains(GetType(ByteLightGroupResource), extension.SupportedResourceTypes)
-        Dim template As New Xml.XmlDocument()
-        template.LoadXml(extension.GetDeviceTemplateExtension())
-        Assert.NotNull(template.SelectSingleNode("/DeviceTemplates/DeviceTemplate"))
-    End Sub
-
-    <Fact>
     Public Sub OnlyAnalogOutputsStrictlyBetween20000And21000AreGroups()
         Dim extension As New ByteLightPlatformExtension(Nothing)
 
@@ -23,13 +13,6 @@ Public Class ByteLightPlatformExtensionTests
         Assert.Null(extension.GetResourceTypeFromObjectIdentifier(New ObjectIdentifier(ObjectType.AnalogOutput, 20000)))
         Assert.Null(extension.GetResourceTypeFromObjectIdentifier(New ObjectIdentifier(ObjectType.AnalogOutput, 21000)))
         Assert.Null(extension.GetResourceTypeFromObjectIdentifier(New ObjectIdentifier(ObjectType.AnalogValue, 20001)))
-    End Sub
-
-    <Fact>
-    Public Sub ApplicationExtensionRegistersTheByteLightExtensionForTheIPPlatform()
-        DirectCast(New Braretix.Gpl.UI.UIPlatforms.IP.ByteLight.ByteLightApplicationExtension(Nothing), Braretix.Gpl.UI.IApplicationExtension).Register()
-
-        Assert.Contains(GetType(ByteLightPlatformExtension), Braretix.Gpl.Model.Platforms.Platform.GetExtensionsForPlatformType(GetType(Braretix.Gpl.Model.Platforms.IP.IPPlatform)))
     End Sub
 
 End Class

@@ -67,7 +67,7 @@ Public Class RestRequestTests
     End Function
 
     <Fact>
-    Public Sub GenericJsonPostCarriesRouteVerbBodyHeadersAndVersion()
+    Public Sub GenericPostsCarryRouteVerbBodyHeadersAndVersionAndOtherMethodsAreRefused()
         Dim info As New GenericRequestCreationInfo(Method.POST, 2, "services/items")
         info.Body = New SimpleBodyCreationInfo("{""name"":""a""}", BodyType.JsonString)
         info.Headers.Add("X-Trace", "t1")
@@ -83,33 +83,26 @@ Public Class RestRequestTests
         Assert.StartsWith("application/json", seen.ContentType)
         Assert.Equal("{""name"":""a""}", seen.Body)
         Assert.Equal("t1", seen.Headers("X-Trace"))
-    End Sub
 
-    <Fact>
-    Public Sub MultiPartPostSendsEachPartAsAFile()
-        Dim info As New GenericRequestCreationInfo(Method.POST, 2, "files")
+        info = New GenericRequestCreationInfo(Method.POST, 2, "files")
         info.Body = New MultiPartBodyCreationInfo({New BodyPartCreationInfo("path", "conf.json", Text.Encoding.UTF8.GetBytes("PAYLOAD"), "application/json")})
 
         NewClient().Execute(RestRequestFactory.CreateRequest(GenericRequestFactory.CreateRequest(info)))
 
-        Dim seen = m_Seen.Single()
+        seen = m_Seen.Last()
         Assert.StartsWith("multipart/form-data", seen.ContentType)
         Assert.Contains("name=""path""", seen.Body)
         Assert.Contains("filename=""conf.json""", seen.Body)
         Assert.Contains("PAYLOAD", seen.Body)
-    End Sub
-
-    <Fact>
-    Public Sub GenericRequestRefusesAnUnsupportedMethod()
         Assert.Throws(Of InvalidOperationException)(Function() GenericRequestFactory.CreateRequest(New GenericRequestCreationInfo(Method.PUT, 2, "x")))
     End Sub
 
     <Fact>
-    Public Sub BasicAuthenticatorSignsInOnceThenTheCookieCarriesTheSession()
+    Public Sub AuthenticatorsSignInOnceThenTheCookieCarriesTheRequests()
         m_Answer = Sub(q, r)
                        If q.Cookies("session") IsNot Nothing Then
                            r.StatusCode = 200
-                       ElseIf q.Headers("Authorization") = "Basic dTpw" Then
+                       ElseIf q.Url.AbsolutePath <> "/api/rest/challenge" AndAlso q.Headers("Authorization") = "Basic dTpw" Then
                            r.AppendCookie(New Cookie("session", "s1", "/"))
                            r.StatusCode = 200
                        Else
@@ -121,10 +114,16 @@ Public Class RestRequestTests
 
         Assert.Equal(HttpStatusCode.OK, client.Execute(RestRequestFactory.CreateRequest(New InformationRequest())).StatusCode)
         Assert.Equal(HttpStatusCode.OK, client.Execute(RestRequestFactory.CreateRequest(New InformationRequest())).StatusCode)
+        Assert.Equal({"/api/rest/info", "/api/rest/info"}, m_Seen.Select(Function(x) x.Path))
+        Assert.Equal({"Basic dTpw", Nothing}, m_Seen.Select(Function(x) x.Headers("Authorization")))
 
-        Assert.Equal("Basic dTpw", m_Seen(0).Headers("Authorization"))
-        Assert.Equal("/api/rest/info", m_Seen(0).Path)
-        Assert.Null(m_Seen(1).Headers("Authorization"))
+        m_Seen.Clear()
+        client = NewClient()
+        client.Authenticator = New HttpBasicWithChallengeAndCookieAuthenticator("Basic dTpw")
+
+        Assert.Equal(HttpStatusCode.OK, client.Execute(RestRequestFactory.CreateRequest(New InformationRequest())).StatusCode)
+        Assert.Equal({"/api/rest/challenge", "/auth/signin", "/auth/signin", "/api/rest/info"}, m_Seen.Select(Function(x) x.Path))
+        Assert.Equal({Nothing, Nothing, "Basic dTpw", Nothing}, m_Seen.Select(Function(x) x.Headers("Authorization")))
     End Sub
 
     <Fact>
@@ -141,27 +140,6 @@ Public Class RestRequestTests
 
         Assert.Equal(42, response.Data)
         Assert.Equal("GET", m_Seen.Single().Method)
-    End Sub
-
-    <Fact>
-    Public Sub ChallengeAnsweredUnauthorizedSignsInWithBasicThenTheCookieCarriesTheRequest()
-        m_Answer = Sub(q, r)
-                       If q.Cookies("session") IsNot Nothing Then
-                           r.StatusCode = 200
-                       ElseIf q.Url.AbsolutePath = "/auth/signin" AndAlso q.Headers("Authorization") = "Basic dTpw" Then
-                           r.AppendCookie(New Cookie("session", "s1", "/"))
-                           r.StatusCode = 200
-                       Else
-                           r.StatusCode = 401
-                       End If
-                   End Sub
-        Dim client = NewClient()
-        client.Authenticator = New HttpBasicWithChallengeAndCookieAuthenticator("Basic dTpw")
-
-        Assert.Equal(HttpStatusCode.OK, client.Execute(RestRequestFactory.CreateRequest(New InformationRequest())).StatusCode)
-
-        Assert.Equal({"/api/rest/challenge", "/auth/signin", "/auth/signin", "/api/rest/info"}, m_Seen.Select(Function(x) x.Path))
-        Assert.Equal({Nothing, Nothing, "Basic dTpw", Nothing}, m_Seen.Select(Function(x) x.Headers("Authorization")))
     End Sub
 
     <Fact>

@@ -8,7 +8,7 @@ Imports Braretix.Scheduler.Model.Data.Bacnet
 Imports Braretix.Scheduler.Model.Enums
 
 ''' <summary>
-''' Issue 27's file job: the Scheduler on the BCP stand-in's controller (stubs/BcpServer, Controller1), a schedule
+''' The file job: the Scheduler on the BCP stand-in's controller (stubs/BcpServer, Controller1), a schedule
 ''' file read, edited, saved and read back through the platform as ImportFromFile and SaveToFile call it.
 ''' </summary>
 Public Class ScheduleFileTests

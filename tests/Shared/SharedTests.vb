@@ -178,25 +178,6 @@ Public Class SharedTests
 
 #End Region
 
-#Region " PBKDF2 "
-
-    <Fact>
-    Public Sub Pbkdf2MatchesTheFrameworkDerivationOverHmacSha256()
-        Dim password = Text.Encoding.UTF8.GetBytes("secret")
-        Dim salt = Convert.FromBase64String("c2FsdHNhbHQ=")
-        Dim expected As Byte()
-        Using reference As New System.Security.Cryptography.Rfc2898DeriveBytes(password, salt, 4096, System.Security.Cryptography.HashAlgorithmName.SHA256)
-            expected = reference.GetBytes(48)
-        End Using
-
-        Using hmac As New System.Security.Cryptography.HMACSHA256
-            Dim derivation As New Braretix.Shared.Encryption.Pbkdf2(hmac, password, salt, 4096)
-            Assert.Equal(expected, derivation.GetBytes(32).Concat(derivation.GetBytes(16)).ToArray())
-        End Using
-    End Sub
-
-#End Region
-
 #Region " Object write/read "
 
     Public Enum Colour

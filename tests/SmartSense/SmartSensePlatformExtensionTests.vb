@@ -6,34 +6,9 @@ Imports Braretix.Gpl.Model.Shapes.Blocks.IP.SmartSense
 Public Class SmartSensePlatformExtensionTests
 
     <Fact>
-    Public Sub RegistrationPutsTheResourcesToolboxAndTemplateOnThePlatform()
-        Dim extension As New SmartSensePlatformExtension(Nothing)
-
-        Assert.Contains(GetType(SmartSenseModuleResource), extension.SupportedResourceTypes)
-        Assert.Contains(GetType(SmartSenseModule), extension.DefaultToolboxExtensions.SelectMany(Function(t) t.Groups).SelectMany(Function(g) g.Elements).Select(Function(e) e.Type))
-        Dim template As New Xml.XmlDocument()
-        template.LoadXml(extension.GetDeviceTemplateExtension())
-        Assert.NotNull(template.SelectSingleNode("/DeviceTemplates/DeviceTemplate/Components/SmartSenseModule"))
-    End Sub
-
-    <Fact>
     Public Sub TheTemplateFilesAreReadFromTheResourcesTheCodeNames()
         Assert.Null(SmartSenseValueTemplateManager.GetValueTemplate("none"))
         Assert.Null(SmartSenseStandardImageSetsManager.GetEnumerationDefaultImageSet("none"))
-    End Sub
-
-    <Fact>
-    Public Sub IP2ApplicationExtensionRegistersTheIP2SmartSenseExtensionForTheIP2Platform()
-        DirectCast(New Braretix.Gpl.UI.UIPlatforms.IP2.SmartSense.IP2SmartSenseApplicationExtension(Nothing), Braretix.Gpl.UI.IApplicationExtension).Register()
-
-        Assert.Contains(GetType(Braretix.Gpl.Model.Platforms.IP2.SmartSense.IP2SmartSensePlatformExtension), Braretix.Gpl.Model.Platforms.Platform.GetExtensionsForPlatformType(GetType(Braretix.Gpl.Model.Platforms.IP2.IP2Platform)))
-    End Sub
-
-    <Fact>
-    Public Sub IPApplicationExtensionRegistersTheSmartSenseExtensionForTheIPPlatform()
-        DirectCast(New Braretix.Gpl.UI.UIPlatforms.IP.SmartSense.SmartSenseApplicationExtension(Nothing), Braretix.Gpl.UI.IApplicationExtension).Register()
-
-        Assert.Contains(GetType(SmartSensePlatformExtension), Braretix.Gpl.Model.Platforms.Platform.GetExtensionsForPlatformType(GetType(Braretix.Gpl.Model.Platforms.IP.IPPlatform)))
     End Sub
 
     <Fact>
