@@ -11,4 +11,7 @@ Public Enum TagAction
    AddHubAndTargets = 1
    RemoveHubAndTargets = 2
    RemoveTargets = 3
+   LinksToTag = AddHubAndTargets
+   TagToLinks = RemoveHubAndTargets
+   MixedToLinks = RemoveTargets
 End Enum

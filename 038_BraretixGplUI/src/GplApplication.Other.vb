@@ -29,9 +29,9 @@ Partial Public Class GplApplication
             Select Case ProjectManager.Project.TagManager.GetLinkActions(links)
                 ' Both directions share one handler, so the action's text is what tells the tag
                 ' manager which way to convert.
-                Case TagAction.AddHubAndTargets
+                Case TagAction.LinksToTag
                     actions.Add(New ShapeActionInfo("Transform to Hub/Target Connection", Nothing, AddressOf OnTransformLinks))
-                Case TagAction.RemoveHubAndTargets, TagAction.RemoveTargets
+                Case TagAction.TagToLinks, TagAction.MixedToLinks
                     actions.Add(New ShapeActionInfo("Transform to Direct Connections", Nothing, AddressOf OnTransformLinks))
             End Select
         End If

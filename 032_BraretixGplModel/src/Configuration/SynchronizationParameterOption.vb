@@ -12,5 +12,7 @@ Public Enum SynchronizationParameterOption
     Standard = 2 ^ 2
     ShowInDatabase = 2 ^ 3
     Both = 2 ^ 4
+    Persistent = 2 ^ 5
+    SaveInKeepSymbolNames = 2 ^ 6
 End Enum
 End Namespace

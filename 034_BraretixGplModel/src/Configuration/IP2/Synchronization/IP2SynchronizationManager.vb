@@ -228,20 +228,20 @@ Public Class IP2SynchronizationManager
         MyBase.AddParameter(New SynchronizationParameter("FirstSynchronization", "First synchronization", False, SynchronizationParameterOption.None))
         ' SaveInKeepSymbolNames is only given to options that change project content.
         ' InitializeTasks checks that option to decide on the early save.
-        MyBase.AddParameter(New SynchronizationParameter("DownloadConfiguration", "Project's configuration", True, SynchronizationParameterOption.RequiresNetworkAccess Or SynchronizationParameterOption.RequiresSavingProject))
-        MyBase.AddParameter(New SynchronizationParameter("SendSchedules", "Force schedule's and calendar's configuration override", False, SynchronizationParameterOption.RequiresNetworkAccess))
-        MyBase.AddParameter(New SynchronizationParameter("WriteGeneralValues", "Reinitialize non-controller specific values", False, SynchronizationParameterOption.RequiresNetworkAccess Or SynchronizationParameterOption.RequiresSavingProject))
-        MyBase.AddParameter(New SynchronizationParameter("WriteControllerSpecificValues", "Reinitialize controller specific values", False, SynchronizationParameterOption.RequiresNetworkAccess Or SynchronizationParameterOption.RequiresSavingProject))
-        MyBase.AddParameter(New SynchronizationParameter("WriteControllerSpecificConfiguration", "Reinitialize controller specific configurations (Network objects)", False, SynchronizationParameterOption.RequiresNetworkAccess Or SynchronizationParameterOption.RequiresSavingProject))
-        MyBase.AddParameter(New SynchronizationParameter("ResetPersistency", "Reinitialize persistency", False, SynchronizationParameterOption.RequiresNetworkAccess))
-        MyBase.AddParameter(New SynchronizationParameter("ReleaseEmergencyOverridesValues", "Release emergency overrides (Priority 1)", False, SynchronizationParameterOption.RequiresNetworkAccess))
-        MyBase.AddParameter(New SynchronizationParameter("ReleaseOverridesValues", "Release overrides (Priority 8 + out of service)", False, SynchronizationParameterOption.RequiresNetworkAccess))
-        MyBase.AddParameter(New SynchronizationParameter("ClearObjectValues", "Clear object’s values (All priorities + out of service)", False, SynchronizationParameterOption.RequiresNetworkAccess))
-        MyBase.AddParameter(New SynchronizationParameter("CompileCodeAndSendToDevice", "Compile code and send it to device", True, SynchronizationParameterOption.RequiresNetworkAccess Or SynchronizationParameterOption.RequiresSavingProject))
-        MyBase.AddParameter(New SynchronizationParameter("RebootController", "Reboot controller", False, SynchronizationParameterOption.RequiresNetworkAccess))
-        MyBase.AddParameter(New SynchronizationParameter("UploadConfiguration", "Upload configuration values from device", True, SynchronizationParameterOption.RequiresNetworkAccess))
-        MyBase.AddParameter(New SynchronizationParameter("UploadNonControllerSpecific", "Update default value of non-controller specific values from priority 16", True, SynchronizationParameterOption.RequiresNetworkAccess))
-        MyBase.AddParameter(New SynchronizationParameter("UploadControllerSpecific", "Update default value of controller specific values from priority 16", True, SynchronizationParameterOption.RequiresNetworkAccess))
+        MyBase.AddParameter(New SynchronizationParameter("DownloadConfiguration", "Project's configuration", True, SynchronizationParameterOption.Persistent Or SynchronizationParameterOption.SaveInKeepSymbolNames))
+        MyBase.AddParameter(New SynchronizationParameter("SendSchedules", "Force schedule's and calendar's configuration override", False, SynchronizationParameterOption.Persistent))
+        MyBase.AddParameter(New SynchronizationParameter("WriteGeneralValues", "Reinitialize non-controller specific values", False, SynchronizationParameterOption.Persistent Or SynchronizationParameterOption.SaveInKeepSymbolNames))
+        MyBase.AddParameter(New SynchronizationParameter("WriteControllerSpecificValues", "Reinitialize controller specific values", False, SynchronizationParameterOption.Persistent Or SynchronizationParameterOption.SaveInKeepSymbolNames))
+        MyBase.AddParameter(New SynchronizationParameter("WriteControllerSpecificConfiguration", "Reinitialize controller specific configurations (Network objects)", False, SynchronizationParameterOption.Persistent Or SynchronizationParameterOption.SaveInKeepSymbolNames))
+        MyBase.AddParameter(New SynchronizationParameter("ResetPersistency", "Reinitialize persistency", False, SynchronizationParameterOption.Persistent))
+        MyBase.AddParameter(New SynchronizationParameter("ReleaseEmergencyOverridesValues", "Release emergency overrides (Priority 1)", False, SynchronizationParameterOption.Persistent))
+        MyBase.AddParameter(New SynchronizationParameter("ReleaseOverridesValues", "Release overrides (Priority 8 + out of service)", False, SynchronizationParameterOption.Persistent))
+        MyBase.AddParameter(New SynchronizationParameter("ClearObjectValues", "Clear object’s values (All priorities + out of service)", False, SynchronizationParameterOption.Persistent))
+        MyBase.AddParameter(New SynchronizationParameter("CompileCodeAndSendToDevice", "Compile code and send it to device", True, SynchronizationParameterOption.Persistent Or SynchronizationParameterOption.SaveInKeepSymbolNames))
+        MyBase.AddParameter(New SynchronizationParameter("RebootController", "Reboot controller", False, SynchronizationParameterOption.Persistent))
+        MyBase.AddParameter(New SynchronizationParameter("UploadConfiguration", "Upload configuration values from device", True, SynchronizationParameterOption.Persistent))
+        MyBase.AddParameter(New SynchronizationParameter("UploadNonControllerSpecific", "Update default value of non-controller specific values from priority 16", True, SynchronizationParameterOption.Persistent))
+        MyBase.AddParameter(New SynchronizationParameter("UploadControllerSpecific", "Update default value of controller specific values from priority 16", True, SynchronizationParameterOption.Persistent))
 
         'Set the parameters direction
         FirstSynchronizationParameter.Direction = SynchronizationDirection.DownloadToDevice
@@ -336,7 +336,7 @@ Public Class IP2SynchronizationManager
     Public Overrides Sub InitializeTasks()
 
         'Do we save in the 'Keep symbols names' mode?
-        If Me.Direction = SynchronizationDirection.DownloadToDevice AndAlso Me.IsParameterOptionSupported(SynchronizationParameterOption.RequiresSavingProject) Then
+        If Me.Direction = SynchronizationDirection.DownloadToDevice AndAlso Me.IsParameterOptionSupported(SynchronizationParameterOption.SaveInKeepSymbolNames) Then
             ' Runs after PrepareProject, because that task is inserted at index 0 once all other
             ' tasks are queued. OriginalResourceManager is therefore set before SaveProject
             ' compares it.
