@@ -23,7 +23,7 @@ Namespace Configuration
         ''' <summary>
         ''' Gets the groups of controller specific property data provided with the target platform.
         ''' </summary>
-        Public ReadOnly Property Groups() As ControllerSpecificDataStoreGroupCollection
+        Public ReadOnly Property Groups() As ControllerSpecificDataStoreGroupCollection Implements IControllerSpecificDataStore.Groups
             Get
                 Return m_Groups
             End Get

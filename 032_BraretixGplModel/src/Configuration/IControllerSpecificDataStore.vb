@@ -1,5 +1,6 @@
 Namespace Configuration
 Public Interface IControllerSpecificDataStore
+    ReadOnly Property Groups() As ControllerSpecificDataStoreGroupCollection
     ReadOnly Property IsEmpty() As Boolean
 End Interface
 

@@ -59,7 +59,7 @@ Namespace Configuration.Bacnet
             End Get
         End Property
 
-        Public ReadOnly Property BinaryConfiguration() As BinaryProperty
+        Public ReadOnly Property BinaryConfiguration() As BinaryProperty Implements ICalendarResource.BinaryConfiguration
             Get
                 Return DirectCast(Me.Properties("CalendarConfiguration"), BinaryProperty)
             End Get
@@ -270,7 +270,7 @@ Namespace Configuration.Bacnet
             End Get
         End Property
 
-        Public ReadOnly Property BinaryConfiguration() As BinaryProperty
+        Public ReadOnly Property BinaryConfiguration() As BinaryProperty Implements IScheduleResource.BinaryConfiguration
             Get
                 Return DirectCast(Me.Properties("ScheduleConfiguration"), BinaryProperty)
             End Get

@@ -36,7 +36,7 @@ Public Class BacnetLcdScreenCustomizableResource
 
     Public Event FavoriteGroupChanged(sender As Object, e As EventArgs)
 
-    Public ReadOnly Property ConfigHolder As LcdScreenCustomizableConfigHolder
+    Public ReadOnly Property ConfigHolder As LcdScreenCustomizableConfigHolder Implements ILcdCustomizableResource.ConfigHolder
         Get
             If m_ConfigurationHolder Is Nothing Then
                 m_ConfigurationHolder = New LcdScreenCustomizableConfigHolder()

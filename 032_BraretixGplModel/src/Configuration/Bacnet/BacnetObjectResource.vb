@@ -34,6 +34,12 @@ Namespace Configuration.Bacnet
 			End Get
 		End Property
 
+		Private ReadOnly Property IBacnetObjectResource_ConfigurableObjectTypes() As Braretix.Network.Data.Bacnet.ObjectType() Implements IBacnetObjectResource.ConfigurableObjectTypes
+			Get
+				Return {Me.GetObjectIdentifier().ObjectType}
+			End Get
+		End Property
+
 #End Region
 
 #Region "Non Serialized"

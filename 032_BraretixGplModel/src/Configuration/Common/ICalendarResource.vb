@@ -5,6 +5,7 @@ Namespace Configuration.Common
     ''' </summary>
     Public Interface ICalendarResource
         Inherits IResourceUser
+        ReadOnly Property BinaryConfiguration As BinaryProperty
         ReadOnly Property XmlConfiguration As StringProperty
 
         ''' <summary>

@@ -2,6 +2,11 @@ Namespace Configuration.Common
     Public Interface ILcdCustomizableResource
 
         ''' <summary>
+        ''' ConfigHolder is read-only; assign a holder only through SetConfigHolder.
+        ''' </summary>
+        ReadOnly Property ConfigHolder As LcdScreenCustomizableConfigHolder
+
+        ''' <summary>
         ''' Starts a change session on the customizable configuration.
         ''' </summary>
         Sub InitChanges()

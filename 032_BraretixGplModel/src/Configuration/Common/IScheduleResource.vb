@@ -11,6 +11,7 @@ Namespace Configuration.Common
         ''' Configuration is kept both as binary and as XML; ICalendarResource exposes the same pair
         ''' for calendars.
         ''' </summary>
+        ReadOnly Property BinaryConfiguration As BinaryProperty
 
         ReadOnly Property XmlConfiguration As StringProperty
 

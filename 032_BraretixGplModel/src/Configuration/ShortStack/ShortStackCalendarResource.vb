@@ -44,7 +44,7 @@ Namespace Configuration.ShortStack
     ''' <summary>
     ''' Returns the binary configuration property.
     ''' </summary>
-    Public ReadOnly Property BinaryConfiguration() As BinaryProperty
+    Public ReadOnly Property BinaryConfiguration() As BinaryProperty Implements ICalendarResource.BinaryConfiguration
       Get
         Return CType(Properties("CalendarConfiguration"), BinaryProperty)
       End Get

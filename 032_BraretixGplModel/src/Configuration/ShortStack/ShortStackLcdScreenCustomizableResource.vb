@@ -33,7 +33,7 @@ Namespace Configuration.ShortStack
         ''' <summary>
         ''' Never returns Nothing: an empty holder is created on first access.
         ''' </summary>
-        Public ReadOnly Property ConfigHolder As LcdScreenCustomizableConfigHolder
+        Public ReadOnly Property ConfigHolder As LcdScreenCustomizableConfigHolder Implements ILcdCustomizableResource.ConfigHolder
             Get
                 If m_ConfigurationHolder Is Nothing Then
                     m_ConfigurationHolder = New LcdScreenCustomizableConfigHolder()

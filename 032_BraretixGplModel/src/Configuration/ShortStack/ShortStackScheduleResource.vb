@@ -33,7 +33,7 @@ Namespace Configuration.ShortStack
         <NonSerialized> _
         Private m_Format As TypeFormatInfo
 
-        Public ReadOnly Property BinaryConfiguration As BinaryProperty
+        Public ReadOnly Property BinaryConfiguration As BinaryProperty Implements IScheduleResource.BinaryConfiguration
             Get
                 Return Properties.Item("ScheduleConfiguration")
             End Get
