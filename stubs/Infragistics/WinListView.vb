@@ -79,7 +79,22 @@ Namespace Infragistics.Win.UltraWinListView
     End Class
 
     Public Class UltraListViewSubItem
+        Friend m_Collection As SubItemsCollection
+        Private m_Value As Object
+        ''' <summary>The value; a new value shows at once in the item's row.</summary>
         Public Property Value As Object
+            Get
+                Return m_Value
+            End Get
+            Set(value As Object)
+                m_Value = value
+                Dim row = m_Collection?.m_Owner?.m_Item
+                If row Is Nothing Then Return
+                Dim i = m_Collection.IndexOf(Me) + 1
+                While row.SubItems.Count <= i : row.SubItems.Add("") : End While
+                row.SubItems(i).Text = Text
+            End Set
+        End Property
         Public Property Tag As Object
         Public Property Appearance As AppearanceBase = New Appearance()
         Public ReadOnly Property Text As String
@@ -91,11 +106,23 @@ Namespace Infragistics.Win.UltraWinListView
 
     Public Class SubItemsCollection
         Inherits List(Of UltraListViewSubItem)
+        Friend ReadOnly m_Owner As UltraListViewItem
+        Friend Sub New(owner As UltraListViewItem)
+            m_Owner = owner
+        End Sub
         Public Overloads Function Add(value As Object) As UltraListViewSubItem
-            Dim s As New UltraListViewSubItem() With {.Value = value}
+            Dim s As New UltraListViewSubItem() With {.Value = value, .m_Collection = Me}
             Add(s)
             Return s
         End Function
+        ''' <summary>The sub item of the list view's column of this key (made when the item has none there yet).</summary>
+        Default Public Overloads ReadOnly Property Item(columnKey As String) As UltraListViewSubItem
+            Get
+                Dim i = m_Owner.Control.SubItemColumns.IndexOf(columnKey)
+                While Count <= i : Add(CObj(Nothing)) : End While
+                Return Me(i)
+            End Get
+        End Property
     End Class
 
     ''' <summary>An item of the list view: a value (first column) and sub item values.</summary>
@@ -115,7 +142,7 @@ Namespace Infragistics.Win.UltraWinListView
             End If
         End Sub
         Public Property Value As Object
-        Public ReadOnly Property SubItems As New SubItemsCollection()
+        Public ReadOnly Property SubItems As New SubItemsCollection(Me)
         Public Property Group As UltraListViewGroup
         Public Property Appearance As AppearanceBase = New Appearance()
         Public Property CheckState As CheckState

@@ -70,6 +70,11 @@ Namespace Infragistics.Win.Misc
         Public Event MouseLeaveClient As EventHandler
         Public Event MouseDownClient As MouseEventHandler
         Public Event MouseUpClient As MouseEventHandler
+        ''' <summary>The client area takes the panel's size at once (also while layout is suspended), so children anchored right keep their places.</summary>
+        Protected Overrides Sub OnSizeChanged(e As EventArgs)
+            If ClientArea IsNot Nothing Then ClientArea.Size = ClientSize
+            MyBase.OnSizeChanged(e)
+        End Sub
         Protected Overrides Sub OnControlAdded(e As ControlEventArgs)
             MyBase.OnControlAdded(e)
             If e.Control Is ClientArea Then
