@@ -34,15 +34,38 @@ Namespace Infragistics.Win.UltraWinEditors
         Public Property Control As Control
         Public Property RightAlignDropDown As DefaultableBoolean
         Public Property DropDownResizeHandleStyle As DropDownResizeHandleStyle
+        Friend Owner As Control
+        Private m_DropDown As ToolStripDropDown
+        ''' <summary>Closes the drop down of Control.</summary>
         Public Sub CloseUp()
+            If m_DropDown IsNot Nothing Then m_DropDown.Close()
         End Sub
+        ''' <summary>Shows Control in a drop down under the editor that holds the button.</summary>
         Public Sub DropDown()
+            If Control Is Nothing OrElse Owner Is Nothing OrElse IsDroppedDown Then Return
+            If m_DropDown Is Nothing Then
+                m_DropDown = New ToolStripDropDown() With {.Padding = Padding.Empty}
+                m_DropDown.Items.Add(New ToolStripControlHost(Control) With {.AutoSize = False, .Size = Control.Size, .Margin = Padding.Empty})
+                AddHandler m_DropDown.Closed, Sub() IsDroppedDown = False
+            End If
+            Control.Visible = True
+            IsDroppedDown = True
+            m_DropDown.Show(Owner, New Point(0, Owner.Height))
         End Sub
         Public Property IsDroppedDown As Boolean
     End Class
 
     Public Class EditorButtonsCollection
         Inherits KeyedSubObjectsCollectionBase(Of EditorButtonBase)
+        Private ReadOnly m_Owner As Control
+        Public Sub New()
+        End Sub
+        Friend Sub New(owner As Control)
+            m_Owner = owner
+        End Sub
+        Protected Overrides Sub OnItemAdded(item As EditorButtonBase)
+            If TypeOf item Is DropDownEditorButton Then DirectCast(item, DropDownEditorButton).Owner = m_Owner
+        End Sub
         Public Overloads Sub AddRange(buttons As EditorButtonBase())
             MyBase.AddRange(buttons)
         End Sub
@@ -170,8 +193,8 @@ Namespace Infragistics.Win.UltraWinEditors
         Public Property CheckedListSettings As Object
         Public Property BorderStyle As UIElementBorderStyle
         Public Property TextRenderingMode As TextRenderingMode
-        Public ReadOnly Property ButtonsRight As New EditorButtonsCollection()
-        Public ReadOnly Property ButtonsLeft As New EditorButtonsCollection()
+        Public ReadOnly Property ButtonsRight As New EditorButtonsCollection(Me)
+        Public ReadOnly Property ButtonsLeft As New EditorButtonsCollection(Me)
         Public ReadOnly Property IsInEditMode As Boolean
             Get
                 Return Focused
@@ -197,7 +220,9 @@ Namespace Infragistics.Win.UltraWinEditors
         End Sub
 
         Protected Overrides Sub OnDropDown(e As EventArgs)
-            RaiseEvent BeforeDropDown(Me, New CancelEventArgs())
+            Dim before As New CancelEventArgs()
+            RaiseEvent BeforeDropDown(Me, before)
+            If before.Cancel Then BeginInvoke(New MethodInvoker(Sub() DroppedDown = False)) : Return
             MyBase.OnDropDown(e)
             RaiseEvent AfterDropDown(Me, EventArgs.Empty)
         End Sub
@@ -209,6 +234,7 @@ Namespace Infragistics.Win.UltraWinEditors
 
         Public Sub CloseEditorButtonDropDowns()
             DroppedDown = False
+            For Each b In ButtonsRight.Concat(ButtonsLeft).OfType(Of DropDownEditorButton)() : b.CloseUp() : Next
         End Sub
 
         Public Sub BeginInit() Implements ISupportInitialize.BeginInit
@@ -229,8 +255,8 @@ Namespace Infragistics.Win.UltraWinEditors
     Public Class UltraTextEditor
         Inherits TextBox
         Implements ISupportInitialize
-        Public ReadOnly Property ButtonsRight As New EditorButtonsCollection()
-        Public ReadOnly Property ButtonsLeft As New EditorButtonsCollection()
+        Public ReadOnly Property ButtonsRight As New EditorButtonsCollection(Me)
+        Public ReadOnly Property ButtonsLeft As New EditorButtonsCollection(Me)
         Public Property Appearance As AppearanceBase = New Appearance()
         Public Property NullText As String = String.Empty
         Public Property UseAppStyling As Boolean
@@ -262,6 +288,7 @@ Namespace Infragistics.Win.UltraWinEditors
             RaiseEvent ValueChanged(Me, EventArgs.Empty)
         End Sub
         Public Sub CloseEditorButtonDropDowns()
+            For Each b In ButtonsRight.Concat(ButtonsLeft).OfType(Of DropDownEditorButton)() : b.CloseUp() : Next
         End Sub
         Public Sub BeginInit() Implements ISupportInitialize.BeginInit
         End Sub
@@ -305,15 +332,37 @@ Namespace Infragistics.Win.UltraWinEditors
                 MyBase.Value = value
             End Set
         End Property
+        Private m_FormatString As String
+        Private m_MaskInput As String
+        ''' <summary>The display format; empty shows the value as MaskInput edits it.</summary>
         Public Property FormatString As String
             Get
-                Return CustomFormat
+                Return m_FormatString
             End Get
             Set(value As String)
-                CustomFormat = value
+                m_FormatString = value
+                ApplyFormat()
             End Set
         End Property
+        ''' <summary>The input mask ({LOC}hh:mm: hours 0-23 and minutes; tt: AM/PM; {time}); else the short date.</summary>
         Public Property MaskInput As String
+            Get
+                Return m_MaskInput
+            End Get
+            Set(value As String)
+                m_MaskInput = value
+                ApplyFormat()
+            End Set
+        End Property
+        Private Sub ApplyFormat()
+            Dim f = Globalization.CultureInfo.CurrentCulture.DateTimeFormat
+            Dim mask = If(m_MaskInput, "").Replace("{LOC}", "")
+            If Not mask.Contains("tt") Then mask = mask.Replace("hh", "HH")
+            mask = mask.Replace("{time}", f.ShortTimePattern)
+            If mask = "" OrElse mask.Contains("{") Then mask = f.ShortDatePattern
+            CustomFormat = If(String.IsNullOrEmpty(m_FormatString), mask, m_FormatString)
+            ShowUpDown = Not mask.Contains("d")
+        End Sub
         Public Property DropDownButtonDisplayStyle As ButtonDisplayStyle
         Public Property SpinButtonDisplayStyle As ButtonDisplayStyle
         Public Property Appearance As AppearanceBase = New Appearance()
