@@ -482,7 +482,7 @@ Namespace Infragistics.Win.UltraWinToolbars
                 Dim m = ToolbarsManager
                 If value AndAlso m IsNot Nothing Then
                     Dim setKey = OptionSetKey
-                    If setKey IsNot Nothing Then
+                    If Not String.IsNullOrEmpty(setKey) Then
                         For Each other In m.Tools.OfType(Of StateButtonTool)()
                             If other IsNot Me AndAlso other.OptionSetKey = setKey Then other.Checked = False
                         Next
@@ -727,6 +727,15 @@ Namespace Infragistics.Win.UltraWinToolbars
         Public Overloads Sub AddRange(tools As ToolBase())
             MyBase.AddRange(tools)
         End Sub
+
+        ''' <summary>Removing a tool from the manager removes the tool of its key with all its instances (toolbars, menus).</summary>
+        Public Overloads Function Remove(tool As ToolBase) As Boolean
+            Dim m = TryCast(Owner, UltraToolbarsManager)
+            If m Is Nothing OrElse Not Exists(tool.Key) Then Return MyBase.Remove(tool)
+            For Each t In m.AllInstances().Where(Function(i) i.Key = tool.Key AndAlso i.m_Collection IsNot Me) : t.m_Collection?.Remove(t) : Next
+            Remove(tool.Key)
+            Return True
+        End Function
 
         Friend IsView As Boolean
 
