@@ -48,6 +48,7 @@ Namespace Infragistics.Win.UltraWinEditors
                 m_DropDown.Items.Add(New ToolStripControlHost(Control) With {.AutoSize = False, .Size = Control.Size, .Margin = Padding.Empty})
                 AddHandler m_DropDown.Closed, Sub() IsDroppedDown = False
             End If
+            Control.Location = Point.Empty
             Control.Visible = True
             IsDroppedDown = True
             m_DropDown.Show(Owner, New Point(0, Owner.Height))
