@@ -4,69 +4,69 @@ Namespace Controls
 ''' Panel must be assigned before Load.
 ''' </summary>
 Public Class DebuggingStatus
+    Inherits UserControl
 
-    Private Const Debugging As String = "Debugging"
-    Private Const NotDebugging As String = "Not Debugging"
-    Private Const DebuggingToolTip As String = "A debug session is running"
-    Private Const NotDebuggingToolTip As String = "No debug session is running"
-
-    Public Property Application As GplApplication
-        Get
-            Return Me.m_Application
-        End Get
-        Set(value As GplApplication)
-            Me.m_Application = value
-        End Set
-    End Property
-    Private WithEvents m_Application As GplApplication
+    Public WithEvents Application As GplApplication
     Public Property Panel As Infragistics.Win.UltraWinStatusBar.UltraStatusPanel
-        Get
-            Return Me.m_Panel
-        End Get
-        Set(value As Infragistics.Win.UltraWinStatusBar.UltraStatusPanel)
-            Me.m_Panel = value
-        End Set
-    End Property
-    Private m_Panel As Infragistics.Win.UltraWinStatusBar.UltraStatusPanel
+
+    Private ReadOnly lblStatus As New Braretix.Win.Controls.Label() With {.AutoSize = True, .Margin = New Padding(0), .Padding = New Padding(0, 2, 0, 0), .Text = "Not Debugging", .UseMnemonic = False}
+    Private ReadOnly pbStatus As New PictureBox() With {.Margin = New Padding(0), .Padding = New Padding(0, 1, 0, 0), .Size = New Size(16, 16)}
+    Private ReadOnly ToolTip1 As New ToolTip() With {.ToolTipTitle = "Debugging Status"}
+
+    Public Sub New()
+        Dim layout As New FlowLayoutPanel() With {.AutoSize = True, .AutoSizeMode = AutoSizeMode.GrowAndShrink, .Margin = New Padding(0), .WrapContents = False}
+        layout.Controls.AddRange({lblStatus, pbStatus})
+        Controls.Add(layout)
+        AutoSize = True
+        AutoSizeMode = AutoSizeMode.GrowAndShrink
+        BackColor = Color.Transparent
+        Padding = New Padding(0, 1, 0, 0)
+        AddHandler lblStatus.Resize, AddressOf StatusText_Resize
+        AddHandler lblStatus.TextChanged, AddressOf StatusText_Resize
+    End Sub
+
     Private Sub DebuggingStatus_Load() Handles MyBase.Load
-        Me.Panel.SizingMode = Infragistics.Win.UltraWinStatusBar.PanelSizingMode.Automatic
-        Me.ToolTip1.ToolTipTitle = "Debugging Status"
-        Me.lblStatus.ForeColor = Infragistics.Win.Office2007ColorTable.Colors.StatusBarForeColor
+        Panel.SizingMode = Infragistics.Win.UltraWinStatusBar.PanelSizingMode.Automatic
+        lblStatus.ForeColor = Infragistics.Win.Office2007ColorTable.Colors.StatusBarForeColor
         UpdateStatus()
     End Sub
 
     Private Sub DebuggingStatus_Disposed() Handles Me.Disposed
-        Me.m_Application = Nothing
+        Application = Nothing
+        ToolTip1.Dispose()
     End Sub
 
-    Private Sub OnDebugSessionChanged(sender As Object, e As EventArgs) Handles m_Application.DebugSessionStarted, m_Application.DebugSessionFinished
+    Private Sub OnDebugSessionChanged(sender As Object, e As EventArgs) Handles Application.DebugSessionStarted, Application.DebugSessionFinished
         UpdateStatus()
     End Sub
 
+    ''' <summary>
+    ''' Shows "Debugging" with a green LED while the application's debug session runs, else "Not Debugging" with a grey one;
+    ''' called from another thread, it queues itself on the control's thread.
+    ''' </summary>
     Public Sub UpdateStatus()
-        Dim active As Boolean = Me.m_Application IsNot Nothing AndAlso Me.m_Application.DebugActive
-        UpdateTextAndImage(active, If(active, Debugging, NotDebugging), If(active, DebuggingToolTip, NotDebuggingToolTip))
+        If InvokeRequired Then
+            BeginInvoke(New MethodInvoker(AddressOf UpdateStatus))
+            Return
+        End If
+        Dim active As Boolean = Application IsNot Nothing AndAlso Application.DebugActive
+        Panel.UltraStatusBar.BeginUpdate()
+        lblStatus.Text = If(active, "Debugging", "Not Debugging")
+        For Each part As Control In {lblStatus, pbStatus}
+            ToolTip1.SetToolTip(part, If(active, "A debug session is running", "No debug session is running"))
+        Next
+        pbStatus.Image = GplApplication.GetApplicationImage(If(active, "LedGreen", "LedGrey"))
+        Panel.Width = Width
+        Panel.UltraStatusBar.EndUpdate()
     End Sub
+
     Public Sub UpdateImage()
         UpdateStatus()
     End Sub
-    Private Delegate Sub UpdateTextAndImageDelegate(active As Boolean, title As String, toolTiptext As String)
-    Private Sub UpdateTextAndImage(active As Boolean, title As String, toolTiptext As String)
-        If Me.InvokeRequired Then
-            Me.BeginInvoke(New UpdateTextAndImageDelegate(AddressOf UpdateTextAndImage), active, title, toolTiptext)
-            Exit Sub
-        End If
-        Me.Panel.UltraStatusBar.BeginUpdate()
-        Me.lblStatus.Text = title
-        Me.ToolTip1.SetToolTip(Me.lblStatus, toolTiptext)
-        Me.ToolTip1.SetToolTip(Me.pbStatus, toolTiptext)
-        Me.pbStatus.Image = GplApplication.GetApplicationImage(If(active, "LedGreen", "LedGrey"))
-        Me.Panel.Width = Me.Width
-        Me.Panel.UltraStatusBar.EndUpdate()
-    End Sub
-    Private Sub StatusText_Resize(sender As System.Object, e As System.EventArgs) Handles lblStatus.Resize, lblStatus.TextChanged
-        Me.Width = Me.pbStatus.Right + 1
-        If Me.Panel IsNot Nothing Then Me.Panel.Width = Me.Width
+
+    Private Sub StatusText_Resize(sender As Object, e As EventArgs)
+        Width = pbStatus.Right + 1
+        If Panel IsNot Nothing Then Panel.Width = Width
     End Sub
 End Class
 End Namespace

@@ -27,30 +27,6 @@ Namespace Shapes.Blocks.IP2
         Public Overrides Function GetPrimeBlockType() As Type
             Return GetType(IP2BacnetHardwareInput)
         End Function
-
-        ''' <summary>
-        ''' The alarm limit ports of the prime block, by the names its CreateAlarmInputPorts gives them.
-        ''' </summary>
-        <System.ComponentModel.Browsable(False)>
-        Public ReadOnly Property AlarmHighLimitInput As InputPort
-            Get
-                Return Me.InputPorts("AlarmHighLimit")
-            End Get
-        End Property
-
-        <System.ComponentModel.Browsable(False)>
-        Public ReadOnly Property AlarmLowLimitInput As InputPort
-            Get
-                Return Me.InputPorts("AlarmLowLimit")
-            End Get
-        End Property
-
-        <System.ComponentModel.Browsable(False)>
-        Public ReadOnly Property AlarmDeadbandInput As InputPort
-            Get
-                Return Me.InputPorts("AlarmDeadband")
-            End Get
-        End Property
     End Class
 
     ''' <summary>
@@ -78,30 +54,6 @@ Namespace Shapes.Blocks.IP2
         Public Overrides Function GetPrimeBlockType() As Type
             Return GetType(IP2BacnetHardwareOutput)
         End Function
-
-        ''' <summary>
-        ''' The alarm limit ports of the prime block, by the names its CreateAlarmInputPorts gives them.
-        ''' </summary>
-        <System.ComponentModel.Browsable(False)>
-        Public ReadOnly Property AlarmHighLimitInput As InputPort
-            Get
-                Return Me.InputPorts("AlarmHighLimit")
-            End Get
-        End Property
-
-        <System.ComponentModel.Browsable(False)>
-        Public ReadOnly Property AlarmLowLimitInput As InputPort
-            Get
-                Return Me.InputPorts("AlarmLowLimit")
-            End Get
-        End Property
-
-        <System.ComponentModel.Browsable(False)>
-        Public ReadOnly Property AlarmDeadbandInput As InputPort
-            Get
-                Return Me.InputPorts("AlarmDeadband")
-            End Get
-        End Property
     End Class
 
     ''' <summary>
@@ -210,30 +162,6 @@ Namespace Shapes.Blocks.IP2
         Public Overrides Function GetPrimeBlockType() As Type
             Return GetType(IP2BacnetAnalogValue)
         End Function
-
-        ''' <summary>
-        ''' The alarm limit ports of the prime block, by the names its CreateAlarmInputPorts gives them.
-        ''' </summary>
-        <System.ComponentModel.Browsable(False)>
-        Public ReadOnly Property AlarmHighLimitInput As InputPort
-            Get
-                Return Me.InputPorts("AlarmHighLimit")
-            End Get
-        End Property
-
-        <System.ComponentModel.Browsable(False)>
-        Public ReadOnly Property AlarmLowLimitInput As InputPort
-            Get
-                Return Me.InputPorts("AlarmLowLimit")
-            End Get
-        End Property
-
-        <System.ComponentModel.Browsable(False)>
-        Public ReadOnly Property AlarmDeadbandInput As InputPort
-            Get
-                Return Me.InputPorts("AlarmDeadband")
-            End Get
-        End Property
     End Class
 
     ''' <summary>
@@ -316,4 +244,28 @@ Namespace Shapes.Blocks.IP2
             Return GetType(IP2BacnetNetworkValue)
         End Function
     End Class
+
+    ''' <summary>
+    ''' The alarm limit ports that the generic hardware input, hardware output and analog value blocks take from their
+    ''' prime blocks, by the names the prime blocks' CreateAlarmInputPorts give them.
+    ''' </summary>
+    Public Module IP2GenericAlarmPorts
+
+        <Runtime.CompilerServices.Extension>
+        Public Function AlarmHighLimitInput(block As Block) As InputPort
+            Return block.InputPorts("AlarmHighLimit")
+        End Function
+
+        <Runtime.CompilerServices.Extension>
+        Public Function AlarmLowLimitInput(block As Block) As InputPort
+            Return block.InputPorts("AlarmLowLimit")
+        End Function
+
+        <Runtime.CompilerServices.Extension>
+        Public Function AlarmDeadbandInput(block As Block) As InputPort
+            Return block.InputPorts("AlarmDeadband")
+        End Function
+
+    End Module
+
 End Namespace
