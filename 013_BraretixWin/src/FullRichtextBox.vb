@@ -13,9 +13,13 @@ Public Class FullRichtextBox : Inherits RichTextBox
 
       ' Loading msftedit.dll registers the RICHEDIT50W window class. If the load fails, the base
       ' class name is kept.
-      If LoadLibrary("msftedit.dll") <> IntPtr.Zero Then
-        value.ClassName = "RICHEDIT50W"
-      End If
+      Try
+        If LoadLibrary("msftedit.dll") <> IntPtr.Zero Then
+          value.ClassName = "RICHEDIT50W"
+        End If
+      Catch ex As Exception When TypeOf ex Is EntryPointNotFoundException OrElse TypeOf ex Is DllNotFoundException
+        ' No kernel32 to load it with (Mono): the load fails as well.
+      End Try
 
       Return value
     End Get

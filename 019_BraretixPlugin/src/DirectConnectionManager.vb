@@ -53,6 +53,8 @@ Public Class DirectConnectionManager
 
         Using dialog As New ServerConnection(m_RuntimeManager, m_Handlers)
             dialog.ShowDialog()
+            ' The handlers are kept for the next dialog: taken out of it before it is disposed.
+            dialog.pnlParameters.Controls.Clear()
         End Using
     End Sub
 

@@ -980,7 +980,7 @@ Public Class Project
   ''' <param name="includeExternalAssemblies">The <seealso cref="Boolean"/> value indicating if external assemblies must be saved with the project.</param>
   Public Sub SaveToFile(fileName As String, format As SerializationFormat, includeExternalAssemblies As Boolean)
     Dim stream As New FileStream(fileName, FileMode.Create)
-    Me.SaveToStream(stream, False, format, includeExternalAssemblies)
+    Me.SaveToStream(stream, True, format, includeExternalAssemblies)
 
     Try
       stream.Close()
