@@ -52,6 +52,21 @@ Public Class GfxProjectFileTests
     End Sub
 
     <Fact>
+    Public Sub ADuplicatedProgrammingSheetHoldsTheBlocksOfItsOriginal()
+        Using main As New Forms.Main()
+            Dim app = Start(main)
+            app.ProjectManager.Project.SetDevicePlatform(New Platforms.IP.IPPlatform(New Network.Data.DynamicDevice(), Nothing))
+            Dim sheet = app.ProjectManager.Project.Documents.OfType(Of DrawingDocument)().Single()
+            sheet.Shapes.Add(New Shapes.Blocks.Absolute())
+
+            app.ProjectManager.DuplicateDocument(sheet) ' Project Explorer > Duplicate
+
+            Dim copy = app.ProjectManager.Project.Documents.OfType(Of DrawingDocument)().Single(Function(d) d IsNot sheet)
+            Assert.Single(copy.Shapes.OfType(Of Shapes.Blocks.Absolute)())
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub AProjectSavedToAFileIsSavedAndOpensAgainWithItsPasswordAndDocuments()
         Using folder As New TempFolder()
             Dim fileName = Path.Combine(folder.Path, "Plant.gfx")
