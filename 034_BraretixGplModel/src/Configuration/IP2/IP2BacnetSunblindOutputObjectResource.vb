@@ -44,6 +44,9 @@ Namespace Configuration.IP2
         <NonSerialized>
         Private m_ConfigurationDataHandler As IP2ResourceConfigurationDataHandler
 
+        <NonSerialized>
+        Private m_Bindings As IP2ObjectAndReliabilityBindings
+
         Public Sub New(index As Integer)
             MyBase.New(index)
             m_ConfigurationDataHandler = New IP2ResourceGenericConfigurationDataHandler(Of IP2SunblindOutputObjectGfxConfigurationAnalyzer)(Me)
@@ -60,6 +63,7 @@ Namespace Configuration.IP2
         Private Sub InitializeBindingManager()
             m_BindingOwnerGuid = IP2BindingManagementResource.GenerateBindingOwnerGuid()
             m_BindingManager = New IP2ResourceBindingManager(Me)
+            m_Bindings = New IP2ObjectAndReliabilityBindings(Me, m_BindingManager, Function() FormatParameters, BacnetSunblindOutputObjectBindingName, BacnetSunblindOutputObjectReliabilityBindingName, "WriteSunblindOutputObject")
         End Sub
 
         Private ReadOnly Property FormatParameters As Dictionary(Of String, ComponentFormatParameter) Implements IComponentFormatParameterProvider.FormatParameters
@@ -99,8 +103,7 @@ Namespace Configuration.IP2
 
         Protected Overrides Sub InternalSetupResource()
             MyBase.InternalSetupResource()
-            TryRefreshBinding(BacnetSunblindOutputObjectBindingName)
-            TryRefreshBinding(BacnetSunblindOutputObjectReliabilityBindingName)
+            m_Bindings.Refresh(InDeserializationProcess, GetModuleResource() IsNot Nothing)
         End Sub
 
         Public Overrides Sub Delete()
@@ -149,58 +152,6 @@ Namespace Configuration.IP2
             Return deleteRequests
         End Function
 
-#Region "Bindings"
-        Public Sub SetupBacnetSunblindOutputObjectBinding(binding As ControlElementBinding)
-            ' Initial synchronization copies the sunblind output object's state into the BACnet object.
-            binding.InitDirection.Value = BindingSynchronizationDirection.FromBToA
-            binding.ElementA.Value = GetBindingPath("WriteBacnet")
-            binding.ElementB.Value = GetBindingPath("WriteSunblindOutputObject")
-            binding.SyncAToB.Value = CreateControlElementSynchronization()
-            binding.SyncBToA.Value = CreateControlElementSynchronization()
-        End Sub
-
-        Public Sub SetupBacnetSunblindOutputObjectReliabilityBinding(binding As PropertyBinding)
-            ' Reliability only flows from the sunblind output object to the BACnet object.
-            binding.InitDirection.Value = BindingSynchronizationDirection.FromBToA
-            binding.ElementA.Value = String.Format("{0}/reliability", GetBindingPath("WriteBacnet").TrimEnd("/"c, "\"c))
-            binding.ElementB.Value = String.Format("{0}/reliability", GetBindingPath("WriteSunblindOutputObject").TrimEnd("/"c, "\"c))
-            binding.SyncAToB.Value = Nothing
-            Dim synchronization As New PropertySynchronization()
-            synchronization.Triggers.Value.Add(New BindingSynchronizationOnChangeTrigger())
-            binding.SyncBToA.Value = synchronization
-        End Sub
-
-        Private Function GetBindingPath(requestName As String) As String
-            Dim componentRequest = DeviceRestComponent.GetComponentRequestFromObject(DevicePlatform, Me, requestName)
-            Dim formattedUri = DeviceRestComponent.FormatParameters(componentRequest.Uri, FormatParameters)
-            Return DeviceRestComponent.MakeAbsoluteUri(formattedUri)
-        End Function
-
-        Private Function CreateControlElementSynchronization() As ControlElementSynchronization
-            Dim synchronization As New ControlElementSynchronization()
-            synchronization.Options.Value.SyncPriorities.Value = True
-            synchronization.Options.Value.SyncOutOfService.Value = True
-            synchronization.Triggers.Value.Add(New BindingSynchronizationOnChangeTrigger())
-            Return synchronization
-        End Function
-
-        Private Function TryRefreshBinding(name As String) As Boolean
-            ' Not built while deserializing or before a module exists: the module supplies the URI
-            ' parameters.
-            If InDeserializationProcess Then Return False
-            If GetModuleResource() Is Nothing Then Return False
-            Select Case name
-                Case BacnetSunblindOutputObjectBindingName
-                    BindingManager.RegisterBinding(name, GetType(ControlElementBinding), Sub(a) SetupBacnetSunblindOutputObjectBinding(CType(a, ControlElementBinding)))
-                Case BacnetSunblindOutputObjectReliabilityBindingName
-                    BindingManager.RegisterBinding(name, GetType(PropertyBinding), Sub(a) SetupBacnetSunblindOutputObjectReliabilityBinding(CType(a, PropertyBinding)))
-                Case Else
-                    Throw New ArgumentException(String.Format("Unsupported binding name: {0}", name))
-            End Select
-            BindingManager.SetupBinding(name)
-            Return True
-        End Function
-#End Region
 
         Private Function ProvideRuntimeObjects() As IP2RuntimeObjectCollection Implements IIP2RuntimeObjectsProvider.ProvideRuntimeObjects
             Return New IP2RuntimeObjectCollection(New IP2RuntimeObject() {Me.CreateRuntimeObjectFromRequest(IP2RuntimeObjectType.SunblindOutputObject, "WriteSunblindOutputObject")})
