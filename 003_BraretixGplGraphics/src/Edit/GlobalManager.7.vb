@@ -34,6 +34,7 @@ Partial Public Class GlobalManager
         ImageManager.StopBlink()
         PrintMouseDownInfo(e)
         MousePoints(Points.MouseDown) = New System.Drawing.Point(e.X, e.Y)
+        MousePoints.ResetPoints(e)
         AutoLinkManager.ResetMovingPortCollections()
         m_MouseMove = e
 

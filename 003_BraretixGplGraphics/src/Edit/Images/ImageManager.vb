@@ -94,9 +94,16 @@ Namespace Edit.Images
         ''' <summary>Repaints the part of the base image inside region (window pixels).</summary>
         Public Sub UpdateBaseImage(ByVal manager As GlobalManager, ByVal region As Region)
             Using g = GetImageGraphicsByIndex(Enums.Images.Base, False)
+                ' Routes the links whose shapes or regions changed since the last paint.
+                manager.MakeLinks(g)
                 g.Clip = region
                 g.Clear(manager.GraphicEditor.BackColor)
-                PaintItems(manager, g, True)
+                ' Items are in page units: window = (page + page location) * percent - scroll.
+                Dim scroll = manager.PointManager.GetScrollPoint()
+                g.TranslateTransform(-scroll.X, -scroll.Y)
+                g.ScaleTransform(manager.Percent, manager.Percent)
+                g.TranslateTransform(manager.PointManager(Locations.Page).X, manager.PointManager(Locations.Page).Y)
+                PaintItems(manager, g, False)
             End Using
         End Sub
 
@@ -241,6 +248,8 @@ Namespace Edit.Images
         Public Function GetTransparentShapeImage(ByVal shapes As IEnumerable(Of Shape), ByVal percent As Single, ByVal opacity As Single, ByVal bound As Rectangle) As Bitmap
             Using img As New Bitmap(Math.Max(1, CInt(bound.Width * percent) + 8), Math.Max(1, CInt(bound.Height * percent) + 8))
                 Using g = System.Drawing.Graphics.FromImage(img)
+                    ' A bitmap's graphics starts with an infinite clip, which the shapes' body clip cannot join.
+                    g.SetClip(New Rectangle(Point.Empty, img.Size))
                     g.ScaleTransform(percent, percent)
                     g.TranslateTransform(-bound.X, -bound.Y)
                     For Each item In shapes
