@@ -735,10 +735,18 @@ Namespace Panes
             End If
         End Sub
 
+        Private m_Entering As Boolean
+
         Private Sub PropertyEditor_Enter(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Enter
-            ' Entering the control hands focus to the grid.
-            propertyGrid.Focus()
-            propertyGrid.Select()
+            ' Entering the control hands focus to the grid; Mono raises Enter again while it does.
+            If m_Entering Then Return
+            m_Entering = True
+            Try
+                propertyGrid.Focus()
+                propertyGrid.Select()
+            Finally
+                m_Entering = False
+            End Try
         End Sub
 
         ''' <summary>
