@@ -148,6 +148,7 @@ Namespace CodeLibrary
       MyBase.New(info, context)
       m_ResourceRelations = New List(Of ResourceRelationship)
       m_BindingStrings = New List(Of String)
+      m_SnippetStreamingContext = TryCast(context.Context, DeserializationStreamingContext)
     End Sub
 
 #End Region
