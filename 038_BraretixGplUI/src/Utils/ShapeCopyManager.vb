@@ -196,7 +196,8 @@ Namespace Utils
             clipboardObj.SetData(m_ClipboardDataType.FullName, True, snippetWrapper)
 
             If img IsNot Nothing Then
-                clipboardObj.SetImage(img)
+                ' A copy: the caller disposes img, and Mono's clipboard reads the image only when asked.
+                clipboardObj.SetImage(New Bitmap(img))
             End If
 
             Try
