@@ -76,7 +76,7 @@ Imports Braretix.Shared.Properties
 
     Public Function GetEffectiveValue() As Object
         For Each priority As PriorityValue In Priorities
-            If priority.GetEffectiveValueProperty IsNot Nothing Then
+            If priority.HasValue Then ' the first slot holding a value (a relinquished slot holds the Null choice)
                 Return priority.GetEffectiveValueProperty.Value
             End If
         Next

@@ -329,11 +329,12 @@ Namespace Xml
     ''' The document as indented XML text.
     ''' </summary>
     Public Shared Function WriteIndentedXml(ByVal document As XmlDocument) As String
-      Using sw As New StringWriter()
-        Using writer As XmlWriter = XmlWriter.Create(sw, New XmlWriterSettings With {.Indent = True})
+      ' Written as UTF-8, so the declaration says utf-8: the callers store the text as UTF-8 bytes (device files).
+      Using ms As New MemoryStream()
+        Using writer As XmlWriter = XmlWriter.Create(ms, New XmlWriterSettings With {.Indent = True, .Encoding = New System.Text.UTF8Encoding(False)})
           document.Save(writer)
         End Using
-        Return sw.ToString()
+        Return System.Text.Encoding.UTF8.GetString(ms.ToArray())
       End Using
     End Function
 

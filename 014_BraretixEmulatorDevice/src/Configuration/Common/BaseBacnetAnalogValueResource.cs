@@ -86,6 +86,7 @@ namespace Braretix.Emulator.Device.Configuration.Common
         {
             base.SetupBacnetProperties();
             StandardObject.PriorityArray = new PriorityArray();
+            for (int slot = 0; slot < 16; slot++) StandardObject.PriorityArray.Priorities.Add(new PriorityValue()); // the sixteen command priorities, all relinquished
             StandardObject.StatusFlags = new BitString<StatusFlags>();
         }
 

@@ -169,6 +169,7 @@ namespace Braretix.Emulator.Device.Configuration.Common
 
 			//hack to not have ObjectPropertyTable problem
 			StandardObject.PriorityArray = new PriorityArray();
+			for (int slot = 0; slot < 16; slot++) StandardObject.PriorityArray.Priorities.Add(new PriorityValue()); // the sixteen command priorities, all relinquished
 			StandardObject.StatusFlags = new BitString<StatusFlags>();
 
 			// Keeps the alarm's AlarmValue in step with later writes to the property.

@@ -1,0 +1,110 @@
+Imports System.Net
+Imports System.Net.Sockets
+Imports System.Reflection
+Imports System.Windows.Forms
+Imports Braretix.Gpl.UI
+Imports Braretix.Gpl.UI.Startup
+Imports Braretix.Plugin
+
+''' <summary>
+''' GFX's main window (038) connected over REST, as its connection dialog connects it, to a REST device started for the
+''' test: the device emulator (017, model Emulator) or the IP2 stand-in. A dialog the window opens is closed and named.
+''' </summary>
+Public NotInheritable Class EmulatorGfxSession
+    Implements IDisposable
+
+    Public ReadOnly Port As Integer
+    Public ReadOnly Url As String
+    Public ReadOnly Dialogs As New List(Of String)
+    Public App As GplApplication
+    Public Main As Forms.Main
+    Private ReadOnly m_Device As Process
+    Private m_Handler As RestConnectionHandler
+    Private m_Server As Object
+    Private ReadOnly m_Guard As New Timer() With {.Interval = 3000}
+    Private ReadOnly m_StarterTypes As List(Of Type)
+    Private ReadOnly m_StartersBefore As List(Of Type)
+    Private ReadOnly m_Connected As FieldInfo
+    Private ReadOnly m_Windows As Object
+
+    ''' <summary>Starts the device (exe beside the tests, with its arguments after the port) and connects GFX to it.</summary>
+    Public Sub New(exe As String, arguments As String)
+        Dim listener As New TcpListener(IPAddress.Loopback, 0)
+        listener.Start()
+        Port = CType(listener.LocalEndpoint, IPEndPoint).Port
+        listener.Stop()
+        Url = "http://127.0.0.1:" & Port & "/api/rest"
+        m_Device = Process.Start(New ProcessStartInfo("mono", """" & ProgramRun.Beside(exe) & """ " & String.Format(arguments, Port)) With {
+            .UseShellExecute = False, .RedirectStandardInput = True, .WorkingDirectory = Path.GetDirectoryName(ProgramRun.Beside(exe))})
+        Dim runtime = GplApplicationRuntimeManager.Instance
+        m_StarterTypes = CType(GetType(PluginStartupManager).GetField("m_StarterTypes", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing), List(Of Type))
+        m_StartersBefore = m_StarterTypes.ToList()
+        m_StarterTypes.Clear()
+        m_Connected = GetType(ApplicationRuntimeManager).GetField("ObjectServerConnectedEvent", BindingFlags.NonPublic Or BindingFlags.Instance)
+        m_Windows = m_Connected.GetValue(runtime)
+        Using client As New WebClient()
+            Dim until = DateTime.Now.AddSeconds(60)
+            Do
+                Try
+                    client.DownloadString(Url)
+                    Exit Do
+                Catch ex As WebException When ex.Response Is Nothing AndAlso DateTime.Now < until
+                    Threading.Thread.Sleep(500)
+                End Try
+            Loop
+        End Using
+        GetType(GplApplicationRuntimeManager).GetMethod("OnStartingApplication", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(runtime, Nothing)
+        m_Connected.SetValue(runtime, Nothing) ' only this session's window hears of the connection
+        m_Handler = New RestConnectionHandler()
+        Main = New Forms.Main()
+        AddHandler m_Guard.Tick, Sub()
+                                     For Each dialog In Application.OpenForms.OfType(Of Form)().Where(Function(f) f.Modal).ToList()
+                                         Dialogs.Add(dialog.Text)
+                                         dialog.Close()
+                                     Next
+                                 End Sub
+        m_Guard.Start()
+        Main.Show()
+        Application.DoEvents()
+        For Each entry In {({"txtAddress", "127.0.0.1"}), ({"txtPort", Port.ToString()}), ({"txtUsername", "admin"}), ({"txtPassword", "admin"})}
+            m_Handler.Controls.Find(entry(0), True).Single().Text = entry(1)
+        Next
+        m_Server = m_Handler.Connect(runtime)
+        Application.DoEvents()
+        App = CType(GetType(Forms.Main).GetField("m_MainUI", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(Main), GplApplication)
+    End Sub
+
+    ''' <summary>A client of the device's REST API with the user GFX signs in with.</summary>
+    Public Function Client() As WebClient
+        Return New WebClient() With {.Credentials = New NetworkCredential("admin", "admin")}
+    End Function
+
+    ''' <summary>Runs the window's message loop until the condition holds or the time is up.</summary>
+    Public Shared Function WaitFor(condition As Func(Of Boolean), seconds As Integer) As Boolean
+        Dim until = DateTime.Now.AddSeconds(seconds)
+        Do Until condition()
+            If DateTime.Now > until Then Return False
+            Application.DoEvents()
+            Threading.Thread.Sleep(50)
+        Loop
+        Return True
+    End Function
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Dim runtime = GplApplicationRuntimeManager.Instance
+        Try
+            App?.ConnectToDevice(Nothing, False, False, False)
+            m_Server?.CloseConnection()
+            Main.Dispose()
+            m_Handler.Dispose()
+            m_Guard.Dispose()
+        Finally
+            m_StarterTypes.Clear()
+            m_StarterTypes.AddRange(m_StartersBefore)
+            m_Connected.SetValue(runtime, m_Windows)
+            GetType(ApplicationRuntimeManager).GetField("m_PluginStarter", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(runtime, Nothing)
+            m_Device.Kill()
+        End Try
+    End Sub
+
+End Class

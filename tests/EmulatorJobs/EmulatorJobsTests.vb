@@ -1,0 +1,48 @@
+Imports Braretix.Gpl.Model
+Imports Braretix.Gpl.Model.Shapes.Blocks
+Imports Braretix.Network.Data.Bacnet
+Imports Braretix.Network.Data.Bacnet.Services
+
+''' <summary>
+''' GFX's IP jobs against the device emulator (017, model Emulator), from GFX's connection on: the program is built and
+''' sent, the device runs it; the project is synchronized and saved to the device; device information; live debugging.
+''' </summary>
+Public Class EmulatorJobsTests
+
+    Private Const Emulator As String = "BraretixEmulatorDeviceRunner.exe"
+
+    ''' <summary>3.25 + 4.5 → Add → Analog Value on the session's sheet.</summary>
+    Private Shared Function AddProgram(session As EmulatorGfxSession) As Add
+        Dim sheet = session.App.ProjectManager.Project.Documents.OfType(Of DrawingDocument)().First()
+        Dim first As New InternalConstantNumeric(3.25), second As New InternalConstantNumeric(4.5), add As New Add()
+        Dim analogValue As New IP.BacnetIPAnalogValue()
+        For Each shape In New Block() {first, second, add, analogValue}
+            sheet.Shapes.Add(shape)
+        Next
+        Block.CreateLink(first.OutputPorts(0), add.InputPorts("Input1"))
+        Block.CreateLink(second.OutputPorts(0), add.InputPorts("Input2"))
+        Block.CreateLink(add.OutputPorts(0), analogValue.InputPorts("Input"))
+        Return add
+    End Function
+
+    ''' <summary>The analog value's present value as the emulator's REST API encodes it (a BACnet application-tagged real).</summary>
+    Private Shared Function RestPresentValue(session As EmulatorGfxSession) As Single
+        Using client = session.Client()
+            Dim bytes = client.DownloadData(session.Url & "/v1/protocols/bacnet/local/objects/analogValue/1/properties/presentValue/-1/bin")
+            Return BitConverter.ToSingle(bytes.Skip(1).Take(4).Reverse().ToArray(), 0)
+        End Using
+    End Function
+
+    <Fact>
+    Public Sub TheSentProgramsAnalogValueReadsTheSum()
+        Using session As New EmulatorGfxSession(Emulator, "-m Emulator -a 127.0.0.1 -p {0}")
+            AddProgram(session)
+            Assert.True(session.App.CompileProject(True, True, True), String.Join(Environment.NewLine, session.Dialogs))
+            Assert.True(EmulatorGfxSession.WaitFor(Function() RestPresentValue(session) = 7.75F, 30), "REST: " & RestPresentValue(session))
+            Dim service = session.App.DevicePlatform.Device.GetService(Of IBacnetService)()
+            Assert.Equal(7.75F, CSng(service.ReadObjectProperty(New ObjectIdentifier(ObjectType.AnalogValue, 1), PropertyIdentifier.PresentValue, GetType(Single))))
+            Assert.Empty(session.Dialogs)
+        End Using
+    End Sub
+
+End Class
