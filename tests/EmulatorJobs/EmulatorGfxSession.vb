@@ -19,6 +19,7 @@ Public NotInheritable Class EmulatorGfxSession
     Public App As GplApplication
     Public Main As Forms.Main
     Private ReadOnly m_Device As Process
+    Private ReadOnly m_Home As New TempFolder()
     Private m_Handler As RestConnectionHandler
     Private m_Server As Object
     Private ReadOnly m_Guard As New Timer() With {.Interval = 3000}
@@ -34,8 +35,10 @@ Public NotInheritable Class EmulatorGfxSession
         Port = CType(listener.LocalEndpoint, IPEndPoint).Port
         listener.Stop()
         Url = "http://127.0.0.1:" & Port & "/api/rest"
-        m_Device = Process.Start(New ProcessStartInfo("mono", """" & ProgramRun.Beside(exe) & """ " & String.Format(arguments, Port)) With {
-            .UseShellExecute = False, .RedirectStandardInput = True, .WorkingDirectory = Path.GetDirectoryName(ProgramRun.Beside(exe))})
+        Dim start As New ProcessStartInfo("mono", """" & ProgramRun.Beside(exe) & """ " & String.Format(arguments, Port)) With {
+            .UseShellExecute = False, .RedirectStandardInput = True, .WorkingDirectory = Path.GetDirectoryName(ProgramRun.Beside(exe))}
+        start.EnvironmentVariables("HOME") = m_Home.Path ' a device of its own: the emulator keeps its files under ~/.config
+        m_Device = Process.Start(start)
         Dim runtime = GplApplicationRuntimeManager.Instance
         m_StarterTypes = CType(GetType(PluginStartupManager).GetField("m_StarterTypes", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing), List(Of Type))
         m_StartersBefore = m_StarterTypes.ToList()
@@ -104,6 +107,8 @@ Public NotInheritable Class EmulatorGfxSession
             m_Connected.SetValue(runtime, m_Windows)
             GetType(ApplicationRuntimeManager).GetField("m_PluginStarter", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(runtime, Nothing)
             m_Device.Kill()
+            m_Device.WaitForExit()
+            m_Home.Dispose()
         End Try
     End Sub
 

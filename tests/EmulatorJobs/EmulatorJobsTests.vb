@@ -2,6 +2,9 @@ Imports Braretix.Gpl.Model
 Imports Braretix.Gpl.Model.Shapes.Blocks
 Imports Braretix.Network.Data.Bacnet
 Imports Braretix.Network.Data.Bacnet.Services
+Imports Braretix.Gpl.Model.Configuration
+Imports Braretix.Gpl.Model.Configuration.IP
+Imports Braretix.Gpl.Model.Platforms.IP
 
 ''' <summary>
 ''' GFX's IP jobs against the device emulator (017, model Emulator), from GFX's connection on: the program is built and
@@ -45,4 +48,31 @@ Public Class EmulatorJobsTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub SynchronizeAndSaveProjectThenTheProjectIsReadBackFromTheDevice()
+        Using session As New EmulatorGfxSession(Emulator, "-m Emulator -a 127.0.0.1 -p {0}")
+            AddProgram(session)
+            Assert.True(session.App.CompileProject(True, True, True))
+            ' A second analog value, as the resource tree's Add action adds it.
+            Dim resources = session.App.ProjectManager.Project.ResourceManager
+            resources.AddResourceInfo(session.App.DevicePlatform.CreateResource(GetType(BacnetIPAnalogValueResource), resources.GetFirstResourceIndex(GetType(BacnetIPAnalogValueResource), True)))
+            ' Synchronize, as the wizard runs it: the platform's manager writes the project to the device.
+            Dim manager = New Synchronization.DefaultSynchronizationManagerCreator().CreateSynchronizationManager(session.App.DevicePlatform)
+            manager.SetResourceManager(session.App.ProjectManager.Project.ResourceManager)
+            manager.Direction = SynchronizationDirection.DownloadToDevice
+            manager.InitializeTasks()
+            manager.Run()
+            Dim failed = manager.Tasks.Where(Function(t) t.HasBeenRun AndAlso Not t.RunResult.Success).Select(Function(t) t.TaskName & ": " & t.RunResult.Exception.ToString()).ToList()
+            Assert.True(failed.Count = 0, String.Join(Environment.NewLine, failed))
+            Assert.True(session.App.SaveProject())
+            Using client = session.Client()
+                Assert.NotEmpty(client.DownloadData(session.Url & "/v1/protocols/bacnet/local/objects/analogValue/2/properties/presentValue/-1/bin")) ' the device has loaded it
+            End Using
+            Dim readBack = CType(session.App.DevicePlatform, IPPlatform).GetProjectFromServer(False)
+            Assert.Single(readBack.Documents.OfType(Of DrawingDocument)().SelectMany(Function(d) d.Shapes.OfType(Of Add)()))
+            Assert.Empty(session.Dialogs)
+        End Using
+    End Sub
+
 End Class
+

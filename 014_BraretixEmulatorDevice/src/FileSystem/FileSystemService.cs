@@ -192,7 +192,7 @@ namespace Braretix.Emulator.Device.FileSystem
             bool overwrite)
         {
             // Check the parameters 
-            if (string.IsNullOrEmpty(destinationPath))
+            if (destinationPath == null) // empty is the files root
                 throw new ArgumentException("Destination path cannot be null");
             if (string.IsNullOrEmpty(destinationFileName))
                 throw new ArgumentException("File destination cannot be null");

@@ -87,7 +87,7 @@ namespace Braretix.Emulator.Device.Configuration.IP
 		protected override void CreateDefaultTimerResource(int index)
 		{
 			// The file number is one-based while index is zero-based, so index 0 writes t1.xml.
-			var filePath = $@"bacnet\configuration\timers\t{index + 1}.xml";
+			var filePath = $"bacnet/configuration/timers/t{index + 1}.xml";
 			// An existing file is never overwritten, so a user-edited timer configuration survives
 			// a restart.
 			if (!Emulator.GetService<FileSystemService>().FileExists(filePath))

@@ -166,7 +166,7 @@ namespace Braretix.Emulator.Device.Configuration.MSTP
         protected override void CreateDefaultTimerResource(int index)
         {
             // File names and the ResourceNumber element are one-based while index is zero-based.
-            string filePath = string.Format("bacnet\\configuration\\timers\\t{0}.xml", index + 1);
+            string filePath = string.Format("bacnet/configuration/timers/t{0}.xml", index + 1);
             FileSystem.FileSystemService fileSystemService = Emulator.GetService<FileSystem.FileSystemService>();
 
             // An existing file is never overwritten, so user-edited timer settings survive.

@@ -201,10 +201,12 @@ namespace Braretix.Emulator.Device.Rest.Controllers.FileSystem
         [Route("{*path}")]
         public async Task<IHttpActionResult> CreateFile([FromUri]string path, [FromUri]int startPosition)
         {
-            if (!ModelState.IsValid)
+            // A file for the files root comes with no path, which the binder reports as missing.
+            if (!ModelState.IsValid && !string.IsNullOrEmpty(path))
             {
                 return BadRequest(ModelState);
             }
+            path = path ?? string.Empty;
             try
             {
                 MultipartFormDataStreamProvider provider = new MultipartFormDataStreamProvider(Helper.Instance.TempFolder);
@@ -231,10 +233,12 @@ namespace Braretix.Emulator.Device.Rest.Controllers.FileSystem
         [Route("{*path}")]
         public async Task<IHttpActionResult> CreateFile([FromUri]string path)
         {
-            if (!ModelState.IsValid)
+            // A file for the files root comes with no path, which the binder reports as missing.
+            if (!ModelState.IsValid && !string.IsNullOrEmpty(path))
             {
                 return BadRequest(ModelState);
             }
+            path = path ?? string.Empty;
             try
             {
                 MultipartFormDataStreamProvider provider = new MultipartFormDataStreamProvider(Helper.Instance.TempFolder);
