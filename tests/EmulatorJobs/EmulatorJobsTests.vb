@@ -74,5 +74,26 @@ Public Class EmulatorJobsTests
         End Using
     End Sub
 
-End Class
+    <Fact>
+    Public Sub DeviceInformationShowsTheEmulatorsData()
+        Using session As New EmulatorGfxSession(Emulator, "-m Emulator -a 127.0.0.1 -p {0}")
+            Dim shown As New Dictionary(Of String, String)
+            Dim poll As New System.Windows.Forms.Timer() With {.Interval = 100}
+            AddHandler poll.Tick, Sub()
+                                      Dim form = System.Windows.Forms.Application.OpenForms.OfType(Of Braretix.Gpl.UI.UIPlatforms.IP.BacnetIPDeviceInformation)().FirstOrDefault(Function(f) f.Visible)
+                                      If form Is Nothing Then Return
+                                      poll.Stop()
+                                      For Each name In {"txtModelName", "txtVersion"}
+                                          shown(name) = form.Controls.Find(name, True).Single().Text
+                                      Next
+                                      form.Close()
+                                  End Sub
+            poll.Start()
+            session.App.DisplayDeviceInformation() ' Tools › Device Information
+            poll.Dispose()
+            Assert.Equal("Emulator (Emulator)", shown("txtModelName"))
+            Assert.Equal("2.0", shown("txtVersion"))
+        End Using
+    End Sub
 
+End Class
