@@ -63,7 +63,11 @@ namespace Microsoft.Owin.Hosting
                     {
                         if (context.Request.HasEntityBody)
                         {
-                            request.Content = new StreamContent(context.Request.InputStream);
+                            // The whole body is read before the request is handled: a body left unread on a kept-alive
+                            // connection would be taken for the next request.
+                            var requestBody = new System.IO.MemoryStream();
+                            await context.Request.InputStream.CopyToAsync(requestBody);
+                            request.Content = new ByteArrayContent(requestBody.ToArray());
                         }
                         foreach (var name in context.Request.Headers.AllKeys)
                         {

@@ -96,4 +96,32 @@ Public Class EmulatorJobsTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub LiveDebuggingShowsTheOutputsTheWatchListAndTheLiveTrendLog()
+        Using session As New EmulatorGfxSession(Emulator, "-m Emulator -a 127.0.0.1 -p {0}")
+            Dim add = AddProgram(session)
+            Dim sheet = session.App.ProjectManager.Project.Documents.OfType(Of DrawingDocument)().First()
+            Dim monitor As New Monitor(), trend As New LiveTrendLog()
+            sheet.Shapes.Add(monitor)
+            sheet.Shapes.Add(trend)
+            Block.CreateLink(add.OutputPorts(0), monitor.InputPorts(0))
+            Block.CreateLink(add.OutputPorts(0), trend.InputPorts(0))
+            monitor.WatchVariableName = "Sum" ' into the watch list
+            Dim trended As New List(Of Double)
+            AddHandler trend.LiveTrendLogValueReceived, Sub(sender, e) trended.Add(e.YValues(0))
+            Assert.True(session.App.CompileProject(True, True, True))
+
+            session.App.StartDebugging() ' Debug › Start
+            Dim debugger = session.App.DevicePlatform.Debugger
+            Dim watch = session.App.ProjectManager.Project.WatchList.GetPointFromVariableName("Sum")
+            Assert.True(EmulatorGfxSession.WaitFor(Function() debugger.GetDebugPointValue(add.OutputPorts(0))?.NumericValue = 7.75 AndAlso watch.LastValueReceived = 7.75F AndAlso trended.Contains(7.75), 30),
+                        String.Join(Environment.NewLine, session.Dialogs))
+            EmulatorGfxSession.WaitFor(Function() False, 3) ' the session goes on
+            Assert.True(debugger.Active)
+            session.App.StopDebugging() ' Debug › Stop
+            Assert.False(debugger.Active)
+            Assert.Empty(session.Dialogs)
+        End Using
+    End Sub
+
 End Class

@@ -1047,6 +1047,8 @@ Namespace Platforms.IP
             ' The program code path is formatted with the root resolution id, passed as its
             ' integer value.
             variableList.Add(DeviceFileComponentFormatParameter.RootId, CInt(ProjectResolutionMode.Root))
+            ' and with the program object's instance, as the sent program's path is (IPProgramOutput).
+            variableList.Add(DeviceFileComponentFormatParameter.ProgramInstance, CStr(Configuration.IP.Synchronization.IPConfigurationAnalyzer.ProgramObjectInstanceId))
 
             Dim codeFilePath As String = DeviceFileComponent.FormatParameters(DirectCast(DeviceTemplate.GetComponent("ProgramCode"), DeviceFileComponent).FilePath, variableList)
 
