@@ -2,7 +2,7 @@
 ' what GFX asks when it connects (019 ObjectServerCreator, 009's REST v2 services, 034's IP2Platform and RestGfxService):
 ' the API versions (open to all), then, with the controller's HTTP basic credentials only (401 otherwise), the v1 sign-in
 ' (info), the v2 platform service (whole, by $select, or one field), the installed packages (none) and the GFX service's
-' files read from the files folder. Everything else is 404 Not Found.
+' files read from the files folder; every other request goes to the controller's resources (IP2StandInDevice.Execute).
 Imports System.Net
 Imports Newtonsoft.Json.Linq
 
@@ -29,9 +29,15 @@ Public Class IP2RestStandInServer
                 Answer(context.Request, context.Response)
             Catch ex As Exception
                 Console.Error.WriteLine(ex)
-                context.Response.StatusCode = HttpStatusCode.InternalServerError
+                Try
+                    context.Response.StatusCode = HttpStatusCode.InternalServerError
+                Catch closed As ObjectDisposedException ' already answered (HttpListener refused the request itself)
+                End Try
             End Try
-            context.Response.Close()
+            Try
+                context.Response.Close()
+            Catch closed As ObjectDisposedException
+            End Try
         Loop
     End Sub
 
@@ -56,7 +62,7 @@ Public Class IP2RestStandInServer
         Dim platform As JObject = m_Device.GetPlatform()
         Select Case True
             Case request.HttpMethod <> "GET"
-                response.StatusCode = HttpStatusCode.NotFound
+                Answer(request, response, path)
             Case path = "v1/info"
                 response.StatusCode = HttpStatusCode.NoContent ' signed in
             Case path = "v2/services/platform"
@@ -81,8 +87,20 @@ Public Class IP2RestStandInServer
                     response.StatusCode = HttpStatusCode.NotFound
                 End If
             Case Else
-                response.StatusCode = HttpStatusCode.NotFound
+                Answer(request, response, path)
         End Select
+    End Sub
+
+    ''' <summary>A request on the controller's resources: its JSON body in, the status and JSON answer out.</summary>
+    Private Sub Answer(request As HttpListenerRequest, response As HttpListenerResponse, path As String)
+        Dim body As JToken = Nothing
+        Using reader As New IO.StreamReader(request.InputStream)
+            Dim text As String = reader.ReadToEnd()
+            If text.Trim().Length > 0 Then body = JToken.Parse(text)
+        End Using
+        Dim answer As JToken = Nothing
+        response.StatusCode = m_Device.Execute(request.HttpMethod, path, body, answer)
+        If answer IsNot Nothing Then WriteJson(response, answer)
     End Sub
 
     Private Shared Sub WriteJson(response As HttpListenerResponse, value As JToken)

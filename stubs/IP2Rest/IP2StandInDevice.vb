@@ -1,5 +1,7 @@
 ' Stand-in for an IP2 controller's REST API, which can't be had here: the controller's own identity (what its
-' platform service reports) and its sign-in, and the folder that holds the files of its GFX service.
+' platform service reports) and its sign-in, the folder that holds the files of its GFX service, and its resources:
+' what is written to a URI is kept and answered back, GFX's configurations (each key with the URIs it wrote) are
+' read back with what those URIs hold now, batches run their requests, and the program takes the state asked of it.
 Imports Newtonsoft.Json.Linq
 
 Public Class IP2StandInDevice
@@ -23,6 +25,83 @@ Public Class IP2StandInDevice
             New JProperty("model-id", ModelId),
             New JProperty("host-id", HostId),
             New JProperty("network", New JObject(New JProperty("hostname", "ip2-" & HostId.Substring(0, 6)), New JProperty("interfaces", New JObject()))))
+    End Function
+
+    ''' <summary>What each resource URI holds (the URI without /api/rest/vN/ and query).</summary>
+    Private ReadOnly m_Resources As New Dictionary(Of String, JToken)(StringComparer.OrdinalIgnoreCase)
+    ''' <summary>GFX's configurations: each key with the references GFX wrote under it (url, transient).</summary>
+    Private ReadOnly m_Configurations As New Dictionary(Of String, JArray)
+
+    ''' <summary>
+    ''' Runs one request on the controller's resources: returns its status and sets what it answers (Nothing: no body).
+    ''' </summary>
+    Public Function Execute(method As String, uri As String, body As JToken, ByRef answer As JToken) As Net.HttpStatusCode
+        Dim path As String = ResourcePath(uri)
+        answer = Nothing
+        SyncLock m_Resources
+            Dim program = Text.RegularExpressions.Regex.Match(path, "^services/gfx/programs/([^/]+)/(stop|run|pause|restart|start-debug|stop-debug|debug-data)$")
+            Select Case True
+                Case method = "POST" AndAlso path = "services/batch"
+                    Dim responses As New JArray()
+                    For Each entry As JToken In body("requests")
+                        Dim entryAnswer As JToken = Nothing
+                        Dim status = Execute(entry.Value(Of String)("method"), entry.Value(Of String)("url"), entry("body"), entryAnswer)
+                        Dim response As New JObject(New JProperty("id", entry("id")), New JProperty("status", CInt(status)))
+                        If entryAnswer IsNot Nothing Then
+                            response.Add("headers", New JObject(New JProperty("Content-Type", "application/json")))
+                            response.Add("body", entryAnswer)
+                        End If
+                        responses.Add(response)
+                    Next
+                    answer = New JObject(New JProperty("responses", responses))
+                Case method = "POST" AndAlso path = "services/gfx/configuration/write"
+                    Dim references As New JArray()
+                    For Each reference As JToken In body("references")
+                        Execute("PUT", reference.Value(Of String)("url"), reference("body"), Nothing)
+                        references.Add(New JObject(New JProperty("url", reference("url")), New JProperty("transient", If(reference("transient"), False))))
+                    Next
+                    m_Configurations(body.Value(Of String)("key")) = references
+                Case method = "POST" AndAlso path = "services/gfx/configuration/read"
+                    Dim configurations As New JObject()
+                    For Each key As String In If(body?("keys")?.Values(Of String)(), m_Configurations.Keys.ToList()) ' no keys: all of them
+                        If m_Configurations.ContainsKey(key) Then
+                            configurations(key) = New JObject(New JProperty("key", key), New JProperty("references", New JArray(
+                                m_Configurations(key).Select(Function(r) New JObject(New JProperty("url", r("url")), New JProperty("body", If(m_Resources.ContainsKey(ResourcePath(r.Value(Of String)("url"))), m_Resources(ResourcePath(r.Value(Of String)("url"))), New JObject())))))))
+                        End If
+                    Next
+                    answer = configurations
+                Case path = "services/gfx/configuration"
+                    answer = New JArray(m_Configurations.Keys)
+                Case path.StartsWith("services/gfx/configuration/delete")
+                    m_Configurations.Remove(path.Substring("services/gfx/configuration/delete".Length).Trim("/"c))
+                Case program.Success
+                    If Not m_Resources.ContainsKey("services/gfx/programs/" & program.Groups(1).Value) Then m_Resources("services/gfx/programs/" & program.Groups(1).Value) = New JObject()
+                    Dim resource = m_Resources("services/gfx/programs/" & program.Groups(1).Value)
+                    Select Case program.Groups(2).Value
+                        Case "stop" : resource("state") = "Stopped"
+                        Case "run", "restart" : resource("state") = "Running"
+                        Case "pause" : resource("state") = "Paused"
+                        Case "debug-data" : answer = New JObject()
+                    End Select
+                Case method = "PUT" OrElse method = "POST"
+                    If path.StartsWith("services/gfx/programs/") Then body("state") = "Stopped" ' loaded, not run yet
+                    m_Resources(path) = body
+                    answer = body
+                Case method = "GET" AndAlso m_Resources.ContainsKey(path)
+                    answer = m_Resources(path)
+                Case method = "DELETE" AndAlso m_Resources.ContainsKey(path)
+                    m_Resources.Remove(path)
+                Case Else
+                    Return Net.HttpStatusCode.NotFound
+            End Select
+        End SyncLock
+        Return Net.HttpStatusCode.OK
+    End Function
+
+    ''' <summary>A request's URI as the resources are kept: no /api/rest/vN/ before it, no query after it.</summary>
+    Private Shared Function ResourcePath(uri As String) As String
+        Dim path As String = uri.Split("?"c)(0).Trim("/"c)
+        Return Text.RegularExpressions.Regex.Replace(path, "^(api/rest/)?v[0-9]+/", "")
     End Function
 
     ''' <summary>

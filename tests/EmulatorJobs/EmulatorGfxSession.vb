@@ -79,7 +79,9 @@ Public NotInheritable Class EmulatorGfxSession
 
     ''' <summary>A client of the device's REST API with the user GFX signs in with.</summary>
     Public Function Client() As WebClient
-        Return New WebClient() With {.Credentials = New NetworkCredential("admin", "admin")}
+        Dim signedIn As New WebClient()
+        signedIn.Headers(HttpRequestHeader.Authorization) = "Basic " & Convert.ToBase64String(Text.Encoding.ASCII.GetBytes("admin:admin"))
+        Return signedIn
     End Function
 
     ''' <summary>Runs the window's message loop until the condition holds or the time is up.</summary>

@@ -1,0 +1,85 @@
+Imports Braretix.Gpl.Model
+Imports Braretix.Gpl.Model.Configuration.IP2.ChangeDetection
+Imports Braretix.Gpl.Model.Shapes.Blocks
+
+''' <summary>
+''' GFX's IP2 jobs against the IP2 controller stand-in (stubs/IP2Rest): a program is sent, and a change made on the
+''' controller is found by GFX's change detection (034).
+''' </summary>
+Public Class IP2StandInJobsTests
+
+    <Fact>
+    Public Sub TheSentProgramsConfigurationChangedOnTheControllerIsDetected()
+        Using files As New TempFolder(), session As New EmulatorGfxSession(Path.Combine("..", "..", "..", "stubs", "IP2Rest", "bin", "Debug", "IP2Rest.exe"), "--port {0} --files """ & files.Path & """")
+            Dim sheet = session.App.ProjectManager.Project.Documents.OfType(Of DrawingDocument)().First()
+            Dim first As New InternalConstantNumeric(3.25), second As New InternalConstantNumeric(4.5), add As New Add()
+            Dim analogValue As New IP2.IP2BacnetAnalogValue()
+            For Each shape In New Block() {first, second, add, analogValue}
+                sheet.Shapes.Add(shape)
+            Next
+            Block.CreateLink(first.OutputPorts(0), add.InputPorts("Input1"))
+            Block.CreateLink(second.OutputPorts(0), add.InputPorts("Input2"))
+            Block.CreateLink(add.OutputPorts(0), analogValue.InputPorts("Input"))
+            Assert.True(session.App.CompileProject(True, True, True), String.Join(Environment.NewLine, session.Dialogs))
+            Assert.Empty(session.Dialogs)
+
+            Dim manager = IP2ChangeDetectionManager.GetOrCreateGlobalInstance(session.App.ProjectManager.Project)
+            Dim same = manager.RequestDetection()
+            same.WaitForCompletion()
+            Assert.Null(same.Error)
+            Assert.All(same.Results, Sub(r) Assert.Null(r.Change))
+
+            ' On the controller, the analog value is renamed.
+            Using client = session.Client()
+                Dim uri = session.Url & "/v2/services/bacnet/local/objects/analog-value/1"
+                Dim value = Newtonsoft.Json.Linq.JObject.Parse(client.DownloadString(uri))
+                value("object-name") = "Renamed on the controller"
+                client.Headers(Net.HttpRequestHeader.ContentType) = "application/json"
+                client.UploadString(uri, "PUT", value.ToString())
+            End Using
+            Dim changed = manager.RequestDetection()
+            changed.WaitForCompletion()
+            Assert.Null(changed.Error)
+            Dim detail = Assert.Single(Assert.Single(changed.Results, Function(r) r.Change IsNot Nothing).Change.Details)
+            Assert.Equal({"Analog Value 1", "Renamed on the controller"}, {detail.ProjectValue, detail.DeviceValue})
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ARequestHttpListenerRefusesLeavesTheStandInAnswering()
+        Using files As New TempFolder()
+            Dim listener As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+            listener.Start()
+            Dim port = CType(listener.LocalEndpoint, Net.IPEndPoint).Port
+            listener.Stop()
+            Dim exe = Path.GetFullPath(ProgramRun.Beside(Path.Combine("..", "..", "..", "stubs", "IP2Rest", "bin", "Debug", "IP2Rest.exe")))
+            Dim standIn = Process.Start(New ProcessStartInfo("mono", """" & exe & """ --port " & port & " --files """ & files.Path & """") With {.UseShellExecute = False, .RedirectStandardOutput = True})
+            Try
+                Dim until = DateTime.Now.AddSeconds(30)
+                Dim answered As Boolean
+                Do Until answered OrElse DateTime.Now > until
+                    Try
+                        Using client As New Net.WebClient()
+                            client.DownloadString("http://127.0.0.1:" & port & "/api/rest")
+                        End Using
+                        answered = True
+                    Catch ex As Net.WebException
+                        Threading.Thread.Sleep(300)
+                    End Try
+                Loop
+                Using tcp As New Net.Sockets.TcpClient("127.0.0.1", port), reader As New StreamReader(tcp.GetStream())
+                    Dim request = Text.Encoding.ASCII.GetBytes("POST /api/rest/v2/services/batch HTTP/1.1" & vbCrLf & "Host: 127.0.0.1" & vbCrLf & vbCrLf) ' no length: HttpListener answers 411
+                    tcp.GetStream().Write(request, 0, request.Length)
+                    Assert.Contains("411", reader.ReadLine())
+                End Using
+                Threading.Thread.Sleep(500)
+                Using client As New Net.WebClient()
+                    Assert.Contains("Versions", client.DownloadString("http://127.0.0.1:" & port & "/api/rest"))
+                End Using
+            Finally
+                standIn.Kill()
+            End Try
+        End Using
+    End Sub
+
+End Class
