@@ -53,9 +53,10 @@ Public Class EmulatorJobsTests
         Using session As New EmulatorGfxSession(Emulator, "-m Emulator -a 127.0.0.1 -p {0}")
             AddProgram(session)
             Assert.True(session.App.CompileProject(True, True, True))
-            ' A second analog value, as the resource tree's Add action adds it.
+            ' A second analog value, as the resource tree's Add action adds it, and a block of it on the sheet.
             Dim resources = session.App.ProjectManager.Project.ResourceManager
             resources.AddResourceInfo(session.App.DevicePlatform.CreateResource(GetType(BacnetIPAnalogValueResource), resources.GetFirstResourceIndex(GetType(BacnetIPAnalogValueResource), True)))
+            session.App.ProjectManager.Project.Documents.OfType(Of DrawingDocument)().First().Shapes.Add(New IP.BacnetIPAnalogValue())
             ' Synchronize, as the wizard runs it: the platform's manager writes the project to the device.
             Dim manager = New Synchronization.DefaultSynchronizationManagerCreator().CreateSynchronizationManager(session.App.DevicePlatform)
             manager.SetResourceManager(session.App.ProjectManager.Project.ResourceManager)
@@ -70,6 +71,7 @@ Public Class EmulatorJobsTests
             End Using
             Dim readBack = CType(session.App.DevicePlatform, IPPlatform).GetProjectFromServer(False)
             Assert.Single(readBack.Documents.OfType(Of DrawingDocument)().SelectMany(Function(d) d.Shapes.OfType(Of Add)()))
+            Assert.Equal(2, readBack.ResourceManager.GetResources(Of BacnetIPAnalogValueResource)(True).Count) ' the block took the added one
             Assert.Empty(session.Dialogs)
         End Using
     End Sub

@@ -184,11 +184,13 @@ Public Enum ResourceMode
     IPNetwork                       = 23 * 2 ^ 11
     Include                         = 24 * 2 ^ 11
     IsWriteableViaInputPortSet      = 25 * 2 ^ 11
-    LevelFive                       = 26 * 2 ^ 11
-    LevelFour                       = 27 * 2 ^ 11
-    LevelOne                        = 28 * 2 ^ 11
-    LevelThree                      = 29 * 2 ^ 11
-    LevelTwo                        = 30 * 2 ^ 11
+    ' The levels are the bits of a value object's mode (the IP value resources name all five): as 032's BACnet values,
+    ' several indexes and resources, shared, inactive allowed, dynamic.
+    LevelFive                       = Dynamic
+    LevelFour                       = InactiveAllowed
+    LevelOne                        = MultipleIndexes
+    LevelThree                      = SharingAllowed
+    LevelTwo                        = MultipleResources
     Master                          = 31 * 2 ^ 11
     NoHardware                      = 32 * 2 ^ 11
     Normal                          = 33 * 2 ^ 11
