@@ -127,7 +127,7 @@ Namespace Tools
         End Property
 
         ''' <summary>
-        ''' Private, so instances only come from the registry through GetTimeZones.
+        ''' Private, so instances only come from the registry (or the system's zones) through GetTimeZones.
         ''' </summary>
         Private Sub New()
 
@@ -147,9 +147,8 @@ Namespace Tools
             Dim zonesKey As RegistryKey = _
                 Registry.LocalMachine.OpenSubKey(TimeZonesRegistryKeyName, False)
 
+            Dim zoneProps As TimeZoneInfo
             If zonesKey IsNot Nothing Then
-                Dim zoneProps As TimeZoneInfo
-
                 For Each zone As String In zonesKey.GetSubKeyNames()
                     zoneProps = New TimeZoneInfo
                     ' If one subkey lacks a usable TZI value, the decode throws. The whole load
@@ -157,13 +156,17 @@ Namespace Tools
                     zoneProps.DecodeRegistryKey(zonesKey.OpenSubKey(zone))
                     zones.Add(zoneProps)
                 Next
-
-                ' Sorts by descending Bias, then by display name.
-                zones.Sort(AddressOf OnCompareZones)
             Else
-                ' Thrown before the cache is set, so the next call reads the registry again.
-                Throw New KeyNotFoundException("Cannot find the windows registry key (Time Zones).")
+                ' No Windows registry (Mono): the zones the system itself knows.
+                For Each zone As Global.System.TimeZoneInfo In Global.System.TimeZoneInfo.GetSystemTimeZones()
+                    zoneProps = New TimeZoneInfo
+                    zoneProps.DecodeSystemTimeZone(zone)
+                    zones.Add(zoneProps)
+                Next
             End If
+
+            ' Sorts by descending Bias, then by display name.
+            zones.Sort(AddressOf OnCompareZones)
 
             _AllZones = zones.ToArray()
 
@@ -190,6 +193,44 @@ Namespace Tools
             m_StandardDate = DecodeSystemDate(tziBytes, 12)
             m_DaylightDate = DecodeSystemDate(tziBytes, 28)
         End Sub
+
+        ''' <summary>
+        ''' Takes the same values from a zone of the system: the biases in minutes (UTC = local
+        ''' time + bias) and the transitions of this year's daylight rule, none when it has no rule.
+        ''' </summary>
+        Private Sub DecodeSystemTimeZone(ByVal zone As Global.System.TimeZoneInfo)
+            m_DisplayName = zone.DisplayName
+            m_DaylightName = zone.DaylightName
+            m_StandardName = zone.StandardName
+            m_Bias = -CInt(zone.BaseUtcOffset.TotalMinutes)
+            m_StandardDate = DateTime.MinValue
+            m_DaylightDate = DateTime.MinValue
+            For Each rule As Global.System.TimeZoneInfo.AdjustmentRule In zone.GetAdjustmentRules()
+                If rule.DateStart.Year <= DateTime.Now.Year AndAlso rule.DateEnd.Year >= DateTime.Now.Year Then
+                    m_DaylightBias = -CInt(rule.DaylightDelta.TotalMinutes)
+                    m_StandardDate = GetTransitionDate(rule.DaylightTransitionEnd)
+                    m_DaylightDate = GetTransitionDate(rule.DaylightTransitionStart)
+                End If
+            Next
+        End Sub
+
+        ''' <summary>
+        ''' The date of a transition in the current year, found as DecodeSystemDate does.
+        ''' </summary>
+        Private Shared Function GetTransitionDate(ByVal transition As Global.System.TimeZoneInfo.TransitionTime) As DateTime
+            Dim time As TimeSpan = transition.TimeOfDay.TimeOfDay
+            If transition.IsFixedDateRule Then
+                ' Counted from the first of the month, so a 29 February gives 1 March in other years.
+                Return New DateTime(DateTime.Now.Year, transition.Month, 1).AddDays(transition.Day - 1) + time
+            End If
+            Dim sDate As New DateTime(DateTime.Now.Year, transition.Month, 1)
+            Dim dayOffset As Integer = transition.DayOfWeek - sDate.DayOfWeek
+            sDate = sDate.AddDays(If(dayOffset >= 0, dayOffset, 7 + dayOffset) + (transition.Week - 1) * 7)
+            If sDate.Month <> transition.Month Then
+                sDate = sDate.AddDays(-7)
+            End If
+            Return sDate + time
+        End Function
 
         ''' <summary>
         ''' Converts a SYSTEMTIME structure into <see cref="DateTime"/>
