@@ -30,6 +30,12 @@ Namespace UIPlatforms.Bacnet
 
 #Region " Public Methods "
 
+        Public Overrides Sub Initialize()
+            MyBase.Initialize()
+
+            RegisterResourceViewers()
+        End Sub
+
         ''' <summary>
         ''' Images of the resources, read from the application's resource images.
         ''' </summary>
@@ -267,6 +273,16 @@ Namespace UIPlatforms.Bacnet
 #End Region
 
 #Region " Private Methods "
+
+        Private Sub RegisterResourceViewers()
+            RegisterResourceViewer(New ResourceViewers.Bacnet.HardwareIOsViewer)
+            RegisterResourceViewer(New ResourceViewers.Bacnet.ObjectsViewer)
+            RegisterResourceViewer(New ResourceViewers.Bacnet.PidViewer)
+            RegisterResourceViewer(New ResourceViewers.Bacnet.InternalVariablesViewer)
+            RegisterResourceViewer(New ResourceViewers.Bacnet.WirelessInputsViewer)
+            RegisterResourceViewer(New ResourceViewers.Bacnet.VavViewer)
+            RegisterResourceViewer(New ResourceViewers.Bacnet.SmartVueViewer)
+        End Sub
 
         Private Sub ShowObjectTree(ByVal isSelected As Func(Of IDisplayableObject, Boolean))
             Using manager As New BacnetResourceConfigurationTreeManager(Application)

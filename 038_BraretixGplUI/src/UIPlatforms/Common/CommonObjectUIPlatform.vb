@@ -488,6 +488,16 @@ Namespace UIPlatforms.Common
             End If
         End Sub
 
+        ''' <summary>
+        ''' Registers the viewer in the Resources Viewer with a "Configure..." item in its context
+        ''' menu that opens the resource tree on the selected resource (a viewer that has its own
+        ''' Configure item keeps it).
+        ''' </summary>
+        Protected Sub RegisterResourceViewer(ByVal viewer As ResourceViewers.ResourceViewGrid)
+            viewer.AddContextMenuItem("Configure", "Configure...", 0, False, False, AddressOf ShowResourceConfigurationFromViewer, Function(action, resourceWrapper) True)
+            Application.ResourcesViewer.RegisterResourceViewer(viewer)
+        End Sub
+
         Protected Overridable Sub ShowResourceConfigurationFromViewer(ByVal action As ContextMenuToolActionInfo, ByVal resourceWrapper As ResourceWrapper())
             If resourceWrapper Is Nothing OrElse resourceWrapper.Length = 0 Then
                 ShowResourceConfiguration()

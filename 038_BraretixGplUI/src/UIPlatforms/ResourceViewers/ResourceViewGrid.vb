@@ -307,7 +307,8 @@ Namespace UIPlatforms.ResourceViewers
         End Sub
 
         Private Sub OnResourceAdded(ByVal sender As Object, ByVal e As ResourceEventArgs)
-            InternalResourceAdded(e.Resource)
+            ' A viewer hears only of the resources it shows.
+            If SupportsResourceType(e.Resource.GetType()) Then InternalResourceAdded(e.Resource)
         End Sub
 
         Private Sub OnResourceRemoved(ByVal sender As Object, ByVal e As ResourceEventArgs)
@@ -377,8 +378,11 @@ Namespace UIPlatforms.ResourceViewers
         End Function
 
         Protected Overridable Sub AddResourceWrapperInView(ByVal wrapper As ResourceWrapper)
-            Dim row As DataGridViewRow = Rows(Rows.Add())
-            row.Tag = wrapper
+            ' The row carries its wrapper before it is added: adding it may select it, and the
+            ' selection handlers read the selected rows' wrappers.
+            Dim row As New DataGridViewRow With {.Tag = wrapper}
+            row.CreateCells(Me)
+            row = Rows(Rows.Add(row))
             If wrapper.Resource IsNot Nothing AndAlso FindRows(wrapper.Resource).Count = 1 Then
                 AddHandler wrapper.Resource.PropertyChanged, AddressOf OnResourcePropertyChanged
             End If
