@@ -832,7 +832,7 @@ Public Class BacnetResourceConfigurationTreeManager
 #Region "Object Before Delete"
 	Protected Overrides Sub OnActionInvoking(ByVal e As ActionInvokingEventArgs)
 		MyBase.OnActionInvoking(e)
-		If Not e.Action.Key.Equals("Delete") Then
+		If Not "Delete".Equals(e.Action.Key) Then
 			Exit Sub
 		End If
 
