@@ -5,6 +5,7 @@ Namespace Lon
     ''' </summary>
     Public MustInherit Class DataEntity
         Inherits Entity
+        Implements ILonDataObject
 
 #Region " CONSTRUCTORS "
 
@@ -16,22 +17,22 @@ Namespace Lon
 
 #Region " EVENTS "
 
-        Public Event ValueChanged(ByVal sender As Object, ByVal e As EventArgs)
+        Public Event ValueChanged(ByVal sender As Object, ByVal e As EventArgs) Implements ILonDataObject.ValueChanged
 
-        Public Event RootFieldNodeChanged(ByVal sender As Object, ByVal e As EventArgs)
+        Public Event RootFieldNodeChanged(ByVal sender As Object, ByVal e As EventArgs) Implements ILonDataObject.RootFieldNodeChanged
 
 #End Region
 
 #Region " PROPERTIES "
 
-        Public MustOverride ReadOnly Property Format() As TypeFormatInfo
-        Public MustOverride Property Value() As Object
-        Public MustOverride Property RawValue() As Byte()
-        Public MustOverride ReadOnly Property RootFieldNode() As Drf.TreeNodeBase
-        Friend MustOverride ReadOnly Property RootFieldCreated() As Boolean
-        Public MustOverride ReadOnly Property [ReadOnly]() As Boolean
-        Public MustOverride ReadOnly Property MaxLength() As Integer
-        Public MustOverride ReadOnly Property Length() As Integer
+        Public MustOverride ReadOnly Property Format() As TypeFormatInfo Implements ILonDataObject.Format
+        Public MustOverride Property Value() As Object Implements ILonDataObject.Value
+        Public MustOverride Property RawValue() As Byte() Implements ILonDataObject.RawValue
+        Public MustOverride ReadOnly Property RootFieldNode() As Drf.TreeNodeBase Implements ILonDataObject.RootFieldNode
+        Friend MustOverride ReadOnly Property RootFieldCreated() As Boolean Implements ILonDataObject.RootFieldCreated
+        Public MustOverride ReadOnly Property [ReadOnly]() As Boolean Implements ILonDataObject.ReadOnly
+        Public MustOverride ReadOnly Property MaxLength() As Integer Implements ILonDataObject.MaxLength
+        Public MustOverride ReadOnly Property Length() As Integer Implements ILonDataObject.Length
 
         ''' <summary>
         ''' Walks up from the owner, never from this entity itself, and returns Nothing when no
@@ -60,7 +61,7 @@ Namespace Lon
             End Get
         End Property
 
-        Public Function GetField(ByVal path As String) As Drf.TreeNodeBase
+        Public Function GetField(ByVal path As String) As Drf.TreeNodeBase Implements ILonDataObject.GetField
             Return Me.RootFieldNode.GetNodeFromPath(path)
         End Function
 
@@ -84,11 +85,11 @@ Namespace Lon
         ''' <summary>
         ''' Non-permanent format change.
         ''' </summary>
-        Public Sub ChangeFormat(ByVal newFormat As TypeFormatInfo)
+        Public Sub ChangeFormat(ByVal newFormat As TypeFormatInfo) Implements ILonDataObject.ChangeFormat
             Me.ChangeFormat(newFormat, False)
         End Sub
 
-        Public MustOverride Sub ChangeFormat(ByVal newFormat As TypeFormatInfo, ByVal permanent As Boolean)
+        Public MustOverride Sub ChangeFormat(ByVal newFormat As TypeFormatInfo, ByVal permanent As Boolean) Implements ILonDataObject.ChangeFormat
 
         ''' <summary>
         ''' Any system other than US switches to the SI defaults.
@@ -101,17 +102,17 @@ Namespace Lon
             End If
         End Sub
 
-        Public Overridable Sub Save()
+        Public Overridable Sub Save() Implements ILonDataObject.Save
             Me.Save(False)
         End Sub
 
-        Public MustOverride Sub Save(ByVal force As Boolean)
+        Public MustOverride Sub Save(ByVal force As Boolean) Implements ILonDataObject.Save
 
-        Public MustOverride Sub Cancel()
+        Public MustOverride Sub Cancel() Implements ILonDataObject.Cancel
 
-        Public MustOverride Sub ResetFormat()
+        Public MustOverride Sub ResetFormat() Implements ILonDataObject.ResetFormat
 
-        Public MustOverride Sub Refresh()
+        Public MustOverride Sub Refresh() Implements ILonDataObject.Refresh
 
         Public Overridable Sub CopyTo(ByVal entity As DataEntity)
             Me.CopyTo(entity, DataEntityCopyOptions.Default)
@@ -130,12 +131,30 @@ Namespace Lon
 
         Public MustOverride Sub CopyTo(ByVal entity As DataEntity, ByVal options As DataEntityCopyOptions)
 
-        Public MustOverride Function IsValueChanged() As Boolean
+        Private Sub LonDataObject_CopyTo(obj As ILonDataObject) Implements ILonDataObject.CopyTo
+            Me.CopyTo(CType(obj, DataEntity))
+        End Sub
+
+        Private Sub LonDataObject_CopyTo(obj As ILonDataObject, options As DataEntityCopyOptions) Implements ILonDataObject.CopyTo
+            Me.CopyTo(CType(obj, DataEntity), options)
+        End Sub
+
+        Private ReadOnly Property LonObject_ProgrammaticName As String Implements ILonObject.ProgrammaticName
+            Get
+                Return ProgrammaticName
+            End Get
+        End Property
+
+        Private Function LonObject_GetObjectFromQuery(query As String, caseSensitive As Boolean) As INetworkObject Implements ILonObject.GetObjectFromQuery
+            Return TryCast(GetObjectFromQuery(query, caseSensitive), INetworkObject)
+        End Function
+
+        Public MustOverride Function IsValueChanged() As Boolean Implements ILonDataObject.HasValueChanged
 
         ''' <summary>
         ''' Lets an element raise the ValueChanged event of its owning entity.
         ''' </summary>
-        Friend Sub NotifyValueChanged(ByVal e As EventArgs)
+        Friend Sub NotifyValueChanged(ByVal e As EventArgs) Implements ILonDataObject.NotifyValueChanged
             Me.OnValueChanged(e)
         End Sub
 

@@ -131,6 +131,7 @@ Public MustInherit Class LonDevice
 #Region "Constructor"
     Protected Sub New(ByVal owner As IDeviceContainer)
         MyBase.New(owner)
+        AddService(New LonDeviceService(Me))
     End Sub
 #End Region
 

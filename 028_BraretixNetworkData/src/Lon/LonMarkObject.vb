@@ -7,6 +7,7 @@ Public MustInherit Class LonMarkObject
     Inherits Entity
     Implements IDatabaseFileContainer
     Implements IXmlTemplateLoadable
+    Implements ILonMarkObject
 
 #Region "Private Members"
     Private m_Status As LonMarkObjectStatus
@@ -23,7 +24,7 @@ Public MustInherit Class LonMarkObject
     End Property
 
     Public MustOverride ReadOnly Property TypeIndex As Integer
-    Public MustOverride ReadOnly Property Index As Integer
+    Public MustOverride ReadOnly Property Index As Integer Implements ILonMarkObject.Index
     Public MustOverride ReadOnly Property NetworkVariables() As GenericNetworkObjectCollection(Of NetworkVariable)
     Public MustOverride ReadOnly Property ConfigurationProperties() As GenericNetworkObjectCollection(Of ConfigurationProperty)
 
@@ -53,7 +54,7 @@ Public MustInherit Class LonMarkObject
 
     Public MustOverride Sub RemoveDatabaseFile(ByVal filename As String) Implements IDatabaseFileContainer.RemoveDatabaseFile
 
-    Public MustOverride Sub SendRequest(ByVal request As Drf.ObjectRequest)
+    Public MustOverride Sub SendRequest(ByVal request As Drf.ObjectRequest) Implements ILonMarkObject.SendRequest
 
     Public MustOverride ReadOnly Property DatabaseFiles As GenericNetworkObjectCollection(Of DatabaseFile) Implements IDatabaseFileContainer.DatabaseFiles
 
@@ -61,7 +62,7 @@ Public MustInherit Class LonMarkObject
     ''' Status is fetched once and cached; later reads return the same object until RefreshStatus is
     ''' called.
     ''' </summary>
-    Public Overridable ReadOnly Property Status As LonMarkObjectStatus
+    Public Overridable ReadOnly Property Status As LonMarkObjectStatus Implements ILonMarkObject.Status
         Get
             If (m_Status Is Nothing) Then
                 m_Status = Me.GetStatus
@@ -98,6 +99,16 @@ Public MustInherit Class LonMarkObject
 #End Region
 
     Protected MustOverride Function GetStatus() As LonMarkObjectStatus
+
+    Private ReadOnly Property LonObject_ProgrammaticName As String Implements ILonObject.ProgrammaticName
+        Get
+            Return ProgrammaticName
+        End Get
+    End Property
+
+    Private Function LonObject_GetObjectFromQuery(query As String, caseSensitive As Boolean) As INetworkObject Implements ILonObject.GetObjectFromQuery
+        Return TryCast(GetObjectFromQuery(query, caseSensitive), INetworkObject)
+    End Function
 
     Public Overrides Function Display() As String
         Return Me.ProgrammaticName
@@ -153,7 +164,7 @@ Public MustInherit Class LonMarkObject
     ''' Clearing first means that if GetStatus throws, the cache stays empty and the next Status
     ''' read fetches again instead of returning the old value.
     ''' </summary>
-    Public Sub RefreshStatus()
+    Public Sub RefreshStatus() Implements ILonMarkObject.RefreshStatus
         ' Force refresh of the status
         m_Status = Nothing
         m_Status = Me.GetStatus

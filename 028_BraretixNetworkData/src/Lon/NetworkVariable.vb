@@ -9,6 +9,7 @@ Namespace Lon
 Public MustInherit Class NetworkVariable
 Inherits DataEntity
 Implements IXmlTemplateLoadable
+Implements INetworkVariable
 
 	Private m_RootField As TreeNodeBase
 
@@ -24,7 +25,7 @@ Implements IXmlTemplateLoadable
 	End Function
 
 
-	Public MustOverride ReadOnly Property Direction As NetworkVariableDirection
+	Public MustOverride ReadOnly Property Direction As NetworkVariableDirection Implements INetworkVariable.Direction
 
 	''' <summary>
 	''' For unbound network variables returns False.
@@ -164,13 +165,13 @@ Implements IXmlTemplateLoadable
 
 	Public MustOverride ReadOnly Property IsChangeableType As Boolean
 
-	Public MustOverride ReadOnly Property Type As TypeFormatInfo
+	Public MustOverride ReadOnly Property Type As TypeFormatInfo Implements INetworkVariable.Type
 
 	Public MustOverride ReadOnly Property TypeIndex As Integer
 
     Public MustOverride ReadOnly Property Selector As Integer
 
-	Public MustOverride ReadOnly Property Index As Integer
+	Public MustOverride ReadOnly Property Index As Integer Implements INetworkVariable.Index
 
 	Public MustOverride ReadOnly Property IsNci As Boolean
 
@@ -182,12 +183,26 @@ Implements IXmlTemplateLoadable
 
 	Public MustOverride Sub RefreshTypeFromServer()
 
+	Private Sub NetworkVariable_RefreshType() Implements INetworkVariable.RefreshType
+		RefreshTypeFromServer()
+	End Sub
+
+	Private Sub NetworkVariable_ChangeType(newType As TypeFormatInfo) Implements INetworkVariable.ChangeType
+		ChangeType(newType, True)
+	End Sub
+
+	Private ReadOnly Property NetworkVariable_LonMarkObject As ILonMarkObject Implements INetworkVariable.LonMarkObject
+		Get
+			Return LonMarkObject
+		End Get
+	End Property
+
 	Public Overridable Function CanChangeType() As Boolean
 		' A type can change only if the variable is changeable and not bound.
 		Return Me.IsChangeableType AndAlso Not Me.IsBound
 	End Function
 
-	Public MustOverride Sub ChangeType(ByVal newType As TypeFormatInfo, ByVal writeSIData As Boolean)
+	Public MustOverride Sub ChangeType(ByVal newType As TypeFormatInfo, ByVal writeSIData As Boolean) Implements INetworkVariable.ChangeType
 
 	Public Overrides Sub Save()
 		Me.Save(True)
@@ -209,7 +224,7 @@ Implements IXmlTemplateLoadable
 	Public Function GetHubList() As NetworkVariableLinkCollection
 		Return Me.GetHubList(True)
 	End Function
-	Public MustOverride Function GetHubList(ByVal allowDuplicateSubnetNodeId As Boolean) As NetworkVariableLinkCollection
+	Public MustOverride Function GetHubList(ByVal allowDuplicateSubnetNodeId As Boolean) As NetworkVariableLinkCollection Implements INetworkVariable.GetHubList
 
 	Public Function GetTargetList() As NetworkVariableLinkCollection
 		Return Me.GetTargetList(True)
@@ -387,11 +402,11 @@ Implements IXmlTemplateLoadable
 		End If
 	End Sub
 
-	Public Sub Rename(ByVal name As String)
+	Public Sub Rename(ByVal name As String) Implements INetworkVariable.Rename
 		Me.Rename(name, False)
 	End Sub
 
-	Public MustOverride Sub Rename(ByVal name As String, ByVal force As Boolean)
+	Public MustOverride Sub Rename(ByVal name As String, ByVal force As Boolean) Implements INetworkVariable.Rename
 
 	''' <summary>
 	''' Resets this entity's configuration properties to default value.

@@ -262,6 +262,7 @@ Namespace Lon.AX
 
             ' Open the connection.
             CType(ObjectServer, AXObjectServer).CommunicationLayer.OpenConnection(serverEndPoint, username, password, Me.TunnelsEndPointInfo)
+            m_ServerEndPoint = serverEndPoint
 
             ' The tree is built before ConnectionStateChanged is raised, so handlers see loaded
             ' networks. If the build throws, the event is not raised.

@@ -1,0 +1,93 @@
+Imports System.Reflection
+Imports System.Windows.Forms
+Imports Braretix.Gpl.UI
+Imports Braretix.Gpl.UI.Startup
+Imports Braretix.Gpl.UI.Utils
+Imports Braretix.Network.Data
+Imports Braretix.Plugin
+
+''' <summary>
+''' GFX's main window (038) connected to the LNS stand-in's network (stubs/LNS) as its "LNS" server type (019) connects:
+''' the network's devices get the platform their program id names (032), and a program drawn on the sheet is built for it.
+''' </summary>
+Public Class GfxLonBuildTests
+
+    <Fact>
+    Public Sub ANeuronChipProgramIsBuilt()
+        BuildOn("Controller1", GetType(Braretix.Gpl.Model.Platforms.NeuronChip.NeuronChipPlatform),
+                GetType(Braretix.Gpl.Model.Shapes.Blocks.NetworkVariableInput), GetType(Braretix.Gpl.Model.Shapes.Blocks.NetworkVariableOutput))
+    End Sub
+
+    <Fact>
+    Public Sub AShortStackProgramIsBuilt()
+        BuildOn("Controller2", GetType(Braretix.Gpl.Model.Platforms.ShortStack.ShortStackPlatform),
+                GetType(Braretix.Gpl.Model.Shapes.Blocks.ShortStack.ShortStackNetworkVariableInput), GetType(Braretix.Gpl.Model.Shapes.Blocks.ShortStack.ShortStackNetworkVariableOutput))
+    End Sub
+
+    Private Shared Sub BuildOn(deviceName As String, platformType As Type, inputType As Type, outputType As Type)
+        ' The LON starter's plug-in info takes the program's version: the domain is given a program as in LonConnectionTests.
+        GetType(LonConnectionTests).GetMethod("GiveTheDomainAProgram", BindingFlags.NonPublic Or BindingFlags.Static).Invoke(Nothing, Nothing)
+        Dim runtime = GplApplicationRuntimeManager.Instance
+        Dim starterTypes = CType(GetType(PluginStartupManager).GetField("m_StarterTypes", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing), List(Of Type))
+        Dim startersBefore = starterTypes.ToList()
+        starterTypes.Clear()
+        Dim connected = GetType(ApplicationRuntimeManager).GetField("ObjectServerConnectedEvent", BindingFlags.NonPublic Or BindingFlags.Instance)
+        Dim windows = connected.GetValue(runtime)
+        Try
+            GetType(GplApplicationRuntimeManager).GetMethod("OnStartingApplication", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(runtime, Nothing)
+            connected.SetValue(runtime, Nothing)
+            Using handler As New LnsConnectionHandler(), main As New Forms.Main(), guard As New Timer() With {.Interval = 3000}
+                Dim dialogs As New List(Of String)
+                AddHandler guard.Tick, Sub()
+                                           For Each dialog In Application.OpenForms.OfType(Of Form)().Where(Function(f) f.Modal).ToList()
+                                               dialogs.Add(dialog.Text)
+                                               dialog.Close()
+                                           Next
+                                       End Sub
+                guard.Start()
+                main.Show()
+                Application.DoEvents()
+                ' The LonWorks folder of the LNS stand-in as an installed LNS gives it: its types folder holds the standard resource files.
+                Braretix.Network.Data.Lon.Drf.DrfManager.LdrfCatalogFilePath = Path.GetFullPath(Path.Combine(ProgramRun.Beside(""), "..", "..", "..", "stubs", "LNS", "bin", "Debug", "LonWorks", "types"))
+                CType(handler, IDirectConnectionHandler).Initialize()
+                handler.Controls.Find("cbNetwork", True).Single().Text = "StandInNetwork"
+                Dim server = CType(handler, IDirectConnectionHandler).Connect(runtime)
+                Dim app = CType(GetType(Forms.Main).GetField("m_MainUI", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(main), GplApplication)
+                Dim device As IDevice
+                Using explorer As New NetworkExplorer()
+                    explorer.RootObject = server
+                    explorer.LoadTreeView()
+                    device = explorer.GetAllEntitiesOfType(Of IDevice)(server).Single(Function(d) d.Name = deviceName)
+                End Using
+                dialogs.Clear() ' GFX's device prompt after the connection, closed: the device is picked below as the prompt picks it
+                app.ConnectToDevice(device, True, True, True)
+                Application.DoEvents()
+                Assert.Empty(dialogs)
+                Assert.IsType(platformType, app.DevicePlatform)
+                Dim sheet = app.ProjectManager.Project.Documents.OfType(Of Braretix.Gpl.Model.DrawingDocument)().First()
+                ' The program: two network variable inputs added into a network variable output.
+                Dim blocks = {inputType, inputType, GetType(Braretix.Gpl.Model.Shapes.Blocks.Add), outputType}.Select(Function(t) CType(Activator.CreateInstance(t), Braretix.Gpl.Model.Shapes.Blocks.Block)).ToList()
+                For Each block In blocks
+                    sheet.Shapes.Add(block)
+                Next
+                Braretix.Gpl.Model.Shapes.Blocks.Block.CreateLink(blocks(0).OutputPorts(0), blocks(2).InputPorts("Input1"))
+                Braretix.Gpl.Model.Shapes.Blocks.Block.CreateLink(blocks(1).OutputPorts(0), blocks(2).InputPorts("Input2"))
+                Braretix.Gpl.Model.Shapes.Blocks.Block.CreateLink(blocks(2).OutputPorts(0), blocks(3).InputPorts(0))
+                Dim built = app.CompileProject(False, False, True)
+                Application.DoEvents()
+                Assert.Empty(dialogs)
+                Assert.True(built, If(built, "", String.Join(Environment.NewLine, app.DevicePlatform.Compiler.Output.Errors.Select(Function(e) e.Message))))
+                Dim statistics = CType(main.Controls.Find("lvwStatistics", True).Single(), ListView).Items.Cast(Of ListViewItem)().Select(Function(i) i.Text).ToList()
+                Assert.Contains(statistics, Function(line) line.StartsWith("Code space usage:"))
+                app.ConnectToDevice(Nothing, False, False, False)
+                server.CloseConnection()
+            End Using
+        Finally
+            starterTypes.Clear()
+            starterTypes.AddRange(startersBefore)
+            connected.SetValue(runtime, windows)
+            GetType(ApplicationRuntimeManager).GetField("m_PluginStarter", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(runtime, Nothing)
+        End Try
+    End Sub
+
+End Class
