@@ -24,7 +24,33 @@ Public Class GfxLonBuildTests
                 GetType(Braretix.Gpl.Model.Shapes.Blocks.ShortStack.ShortStackNetworkVariableInput), GetType(Braretix.Gpl.Model.Shapes.Blocks.ShortStack.ShortStackNetworkVariableOutput))
     End Sub
 
+    ''' <summary>A program of two network variable inputs added into a network variable output, built with its statistics.</summary>
     Private Shared Sub BuildOn(deviceName As String, platformType As Type, inputType As Type, outputType As Type)
+        WithGfxOn(deviceName,
+            Sub(app, main, dialogs)
+                Assert.IsType(platformType, app.DevicePlatform)
+                Dim sheet = app.ProjectManager.Project.Documents.OfType(Of Braretix.Gpl.Model.DrawingDocument)().First()
+                Dim blocks = {inputType, inputType, GetType(Braretix.Gpl.Model.Shapes.Blocks.Add), outputType}.Select(Function(t) CType(Activator.CreateInstance(t), Braretix.Gpl.Model.Shapes.Blocks.Block)).ToList()
+                For Each block In blocks
+                    sheet.Shapes.Add(block)
+                Next
+                Braretix.Gpl.Model.Shapes.Blocks.Block.CreateLink(blocks(0).OutputPorts(0), blocks(2).InputPorts("Input1"))
+                Braretix.Gpl.Model.Shapes.Blocks.Block.CreateLink(blocks(1).OutputPorts(0), blocks(2).InputPorts("Input2"))
+                Braretix.Gpl.Model.Shapes.Blocks.Block.CreateLink(blocks(2).OutputPorts(0), blocks(3).InputPorts(0))
+                Dim built = app.CompileProject(False, False, True)
+                Application.DoEvents()
+                Assert.Empty(dialogs)
+                Assert.True(built, If(built, "", String.Join(Environment.NewLine, app.DevicePlatform.Compiler.Output.Errors.Select(Function(e) e.Message))))
+                Dim statistics = CType(main.Controls.Find("lvwStatistics", True).Single(), ListView).Items.Cast(Of ListViewItem)().Select(Function(i) i.Text).ToList()
+                Assert.Contains(statistics, Function(line) line.StartsWith("Code space usage:"))
+            End Sub)
+    End Sub
+
+    ''' <summary>
+    ''' GFX's main window connected to the LNS stand-in's network as the server connection dialog connects it, with the device
+    ''' picked as the device prompt picks it; a window the program opens is closed and its title handed to the action.
+    ''' </summary>
+    Private Shared Sub WithGfxOn(deviceName As String, action As Action(Of GplApplication, Forms.Main, List(Of String)))
         ' The LON starter's plug-in info takes the program's version: the domain is given a program as in LonConnectionTests.
         GetType(LonConnectionTests).GetMethod("GiveTheDomainAProgram", BindingFlags.NonPublic Or BindingFlags.Static).Invoke(Nothing, Nothing)
         Dim runtime = GplApplicationRuntimeManager.Instance
@@ -63,22 +89,7 @@ Public Class GfxLonBuildTests
                 app.ConnectToDevice(device, True, True, True)
                 Application.DoEvents()
                 Assert.Empty(dialogs)
-                Assert.IsType(platformType, app.DevicePlatform)
-                Dim sheet = app.ProjectManager.Project.Documents.OfType(Of Braretix.Gpl.Model.DrawingDocument)().First()
-                ' The program: two network variable inputs added into a network variable output.
-                Dim blocks = {inputType, inputType, GetType(Braretix.Gpl.Model.Shapes.Blocks.Add), outputType}.Select(Function(t) CType(Activator.CreateInstance(t), Braretix.Gpl.Model.Shapes.Blocks.Block)).ToList()
-                For Each block In blocks
-                    sheet.Shapes.Add(block)
-                Next
-                Braretix.Gpl.Model.Shapes.Blocks.Block.CreateLink(blocks(0).OutputPorts(0), blocks(2).InputPorts("Input1"))
-                Braretix.Gpl.Model.Shapes.Blocks.Block.CreateLink(blocks(1).OutputPorts(0), blocks(2).InputPorts("Input2"))
-                Braretix.Gpl.Model.Shapes.Blocks.Block.CreateLink(blocks(2).OutputPorts(0), blocks(3).InputPorts(0))
-                Dim built = app.CompileProject(False, False, True)
-                Application.DoEvents()
-                Assert.Empty(dialogs)
-                Assert.True(built, If(built, "", String.Join(Environment.NewLine, app.DevicePlatform.Compiler.Output.Errors.Select(Function(e) e.Message))))
-                Dim statistics = CType(main.Controls.Find("lvwStatistics", True).Single(), ListView).Items.Cast(Of ListViewItem)().Select(Function(i) i.Text).ToList()
-                Assert.Contains(statistics, Function(line) line.StartsWith("Code space usage:"))
+                action(app, main, dialogs)
                 app.ConnectToDevice(Nothing, False, False, False)
                 server.CloseConnection()
             End Using
