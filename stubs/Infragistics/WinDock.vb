@@ -204,7 +204,7 @@ Namespace Infragistics.Win.UltraWinDock
         End Property
         Public ReadOnly Property DockAreaPane As DockAreaPane
             Get
-                Dim p = m_Parent
+                Dim p As DockablePaneBase = Me
                 While p IsNot Nothing AndAlso Not TypeOf p Is DockAreaPane
                     p = p.m_Parent
                 End While
