@@ -151,10 +151,10 @@ Namespace VisualHint.SmartPropertyGrid
             End Get
             Set(value As Object())
                 m_SelectedObjects = If(value, New Object() {})
-                If m_SelectedObjects.Length = 0 Then
+                If m_SelectedObjects.All(Function(o) o Is Nothing) Then
                     m_Grid.SelectedObject = Nothing
                 Else
-                    m_Grid.SelectedObjects = m_SelectedObjects.Select(Function(o) CObj(New SelectionView(Me, o))).ToArray()
+                    m_Grid.SelectedObjects = m_SelectedObjects.Where(Function(o) o IsNot Nothing).Select(Function(o) CObj(New SelectionView(Me, o))).ToArray()
                 End If
                 RaiseEvent SelectedObjectChanged(Me, EventArgs.Empty)
             End Set
