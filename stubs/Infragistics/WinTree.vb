@@ -312,6 +312,22 @@ Namespace Infragistics.Win.UltraWinTree
         End Sub
     End Class
 
+    ''' <summary>A node's appearance that tells the node when its image is set.</summary>
+    Friend Class NodeImageAppearance
+        Inherits Appearance
+        Friend Changed As Action
+        Private m_Image As Object
+        Public Overrides Property Image As Object
+            Get
+                Return m_Image
+            End Get
+            Set(value As Object)
+                m_Image = value
+                Changed?.Invoke()
+            End Set
+        End Property
+    End Class
+
     Public Class UltraTreeNodeColumn
         Inherits KeyedSubObjectBase
         Public Sub New()
@@ -461,6 +477,13 @@ Namespace Infragistics.Win.UltraWinTree
                 Return Item(column.Key)
             End Get
         End Property
+        ''' <summary>The cell of the tree's column at <paramref name="index"/>.</summary>
+        Default Public ReadOnly Property Item(index As Integer) As UltraTreeNodeCell
+            Get
+                Dim columns = m_Node.Control?.ColumnSettings.RootColumnSet.Columns
+                Return Item(If(columns IsNot Nothing AndAlso index < columns.Count, columns(index).Key, CStr(index)))
+            End Get
+        End Property
         Public ReadOnly Property Count As Integer
             Get
                 Return m_Cells.Count
@@ -482,11 +505,13 @@ Namespace Infragistics.Win.UltraWinTree
         Public Sub New()
             m_Nodes = New TreeNodesCollection(Me)
             LeftImages.Changed = AddressOf UpdateImage
+            Override.NodeAppearance = New NodeImageAppearance() With {.Changed = AddressOf UpdateImage}
             Cells = New CellsCollection(Me)
         End Sub
         Public Sub New(key As String)
             Me.New()
             Me.Key = key
+            Me.Text = key
         End Sub
         Public Sub New(key As String, text As String)
             Me.New(key)
@@ -575,6 +600,7 @@ Namespace Infragistics.Win.UltraWinTree
                 Dim t = Control
                 If t Is Nothing Then Return
                 If value Then
+                    If Not {SelectType.Extended, SelectType.ExtendedAutoDrag}.Contains(t.Override.SelectionType) Then t.SelectedNodes.Clear()
                     If Not t.SelectedNodes.Contains(Me) Then t.SelectedNodes.Add(Me)
                     t.SelectFromCode(Me)
                 Else
@@ -663,6 +689,7 @@ Namespace Infragistics.Win.UltraWinTree
             Dim img As Image = Nothing
             If LeftImages.Count > 0 Then img = t.ResolveImage(LeftImages(0))
             If img Is Nothing Then img = t.ResolveImage(Appearance.Image)
+            If img Is Nothing Then img = t.ResolveImage(Override.NodeAppearance.Image)
             If img Is Nothing Then
                 ImageKey = t.BlankImageKey
                 SelectedImageKey = t.BlankImageKey
@@ -756,6 +783,10 @@ Namespace Infragistics.Win.UltraWinTree
         Public Sub ResetSelected()
             Selected = False
         End Sub
+        ''' <summary>Takes the node (and its descendants) out of its collection and the tree's selection.</summary>
+        Public Shadows Sub Remove()
+            If ParentNodesCollection Is Nothing Then MyBase.Remove() Else ParentNodesCollection.Remove(Me)
+        End Sub
     End Class
 
     ''' <summary>The child nodes of a tree or a node.</summary>
@@ -835,6 +866,7 @@ Namespace Infragistics.Win.UltraWinTree
             If t IsNot Nothing AndAlso Not t.OnNodeAdding(node) Then Return
             Inner.Insert(index, node)
             node.Attached()
+            If t IsNot Nothing AndAlso t.ColumnSettings.RootColumnSet.Columns.Count > 0 Then t.DrawMode = TreeViewDrawMode.OwnerDrawText
             If t IsNot Nothing Then t.OnNodeAdded(node)
         End Sub
         Public Function Insert(index As Integer, key As String, text As String) As UltraTreeNode
@@ -844,8 +876,8 @@ Namespace Infragistics.Win.UltraWinTree
         End Function
         Public Sub Remove(node As UltraTreeNode)
             Dim t = Tree
-            If t IsNot Nothing Then t.SelectedNodes.Remove(node)
             Inner.Remove(node)
+            If t IsNot Nothing Then t.SelectedNodes.RemoveAll(Function(n) n Is node OrElse node.IsAncestorOf(n))
             If t IsNot Nothing Then t.OnNodeRemoved(node)
         End Sub
         Public Sub RemoveAt(index As Integer)
@@ -853,8 +885,9 @@ Namespace Infragistics.Win.UltraWinTree
         End Sub
         Public Sub Clear()
             Dim t = Tree
-            If t IsNot Nothing Then t.SelectedNodes.Clear()
+            Dim removed = Me.ToList()
             Inner.Clear()
+            If t IsNot Nothing Then t.SelectedNodes.RemoveAll(Function(n) removed.Any(Function(r) r Is n OrElse r.IsAncestorOf(n)))
         End Sub
         Public Function IndexOf(node As UltraTreeNode) As Integer
             Return Inner.IndexOf(node)
@@ -1140,7 +1173,7 @@ Namespace Infragistics.Win.UltraWinTree
             If Not m_ImageKeys.TryGetValue(img, key) Then
                 key = "img" & m_ImageKeys.Count
                 m_ImageKeys(img) = key
-                m_Images.Images.Add(key, img)
+                m_Images.Images.Add(key, New Bitmap(img))
             End If
             Return key
         End Function
@@ -1318,6 +1351,24 @@ Namespace Infragistics.Win.UltraWinTree
             End Select
         End Sub
         Public Event CellValueChanged As EventHandler(Of CellValueChangedEventArgs)
+
+        ''' <summary>Draws the cells of a node in the columns of the tree's column set (the first column takes the width the others leave).</summary>
+        Protected Overrides Sub OnDrawNode(e As DrawTreeNodeEventArgs)
+            Dim node = TryCast(e.Node, UltraTreeNode)
+            Dim columns = ColumnSettings.RootColumnSet.Columns.Where(Function(c) c.Visible).ToList()
+            If node Is Nothing OrElse columns.Count = 0 Then e.DrawDefault = True : Return
+            Dim widthOf = Function(c As UltraTreeNodeColumn) If(c.LayoutInfo.PreferredLabelSize.Width > 0, c.LayoutInfo.PreferredLabelSize.Width, c.Width)
+            Dim x = e.Bounds.X
+            Dim selected = (e.State And TreeNodeStates.Selected) <> 0
+            e.Graphics.FillRectangle(If(selected, SystemBrushes.Highlight, New SolidBrush(BackColor)), x, e.Bounds.Y, ClientSize.Width - x, e.Bounds.Height)
+            For Each column In columns
+                Dim w = If(column Is columns(0), Math.Max(40, ClientSize.Width - x - columns.Skip(1).Sum(widthOf)), widthOf(column))
+                Dim cell = node.Cells(column)
+                Dim color = If(selected, SystemColors.HighlightText, If(cell.Appearance.ForeColor.IsEmpty, ForeColor, cell.Appearance.ForeColor))
+                TextRenderer.DrawText(e.Graphics, cell.Text, cell.Appearance.FontData.ToFont(Font), New Rectangle(x, e.Bounds.Y, w, e.Bounds.Height), color, TextFormatFlags.EndEllipsis Or TextFormatFlags.VerticalCenter Or TextFormatFlags.NoPrefix)
+                x += w
+            Next
+        End Sub
 
         ''' <summary>Sets Scrollable back to its default (scroll bars shown when needed).</summary>
         Public Sub ResetScrollable()
