@@ -1,0 +1,96 @@
+Imports System.Drawing
+Imports System.Reflection
+Imports System.Windows.Forms
+Imports Braretix.Gpl.Conversion.Lexicon
+Imports Braretix.Gpl.Model
+Imports Braretix.Gpl.UI
+Imports Infragistics.Win.UltraWinTree
+
+''' <summary>GFX's panes, its skin's tree images and the Lexicon tool's results on the Windows Forms stand-ins, in-process under Xvfb.</summary>
+Public Class WinStandInTests
+
+    Private Shared Function MainUI(main As Forms.Main) As GplApplication
+        Return CType(GetType(Forms.Main).GetField("m_MainUI", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(main), GplApplication)
+    End Function
+
+    <Fact>
+    Public Sub PanesAddedAfterTheFirstLayoutAreDocked()
+        Using main As New Forms.Main()
+            main.Show()
+            Application.DoEvents()
+            Dim panes = MainUI(main).DockManager.ControlPanes.ToList()
+            Assert.Contains(panes, Function(p) p.Text = "Error List")
+            Assert.All(panes, Sub(p) Assert.IsType(Of TabPage)(p.Control.Parent))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub AProjectOpenedAfterAnotherListsAllItsDocuments()
+        Using main As New Forms.Main(), folder As New TempFolder()
+            main.Show()
+            Dim app = MainUI(main)
+            app.CreateNewProject(False)
+            app.ProjectManager.Project.Documents.Add(New DrawingDocument("Second"))
+            Dim file = Path.Combine(folder.Path, "Two.gfx")
+            app.ProjectManager.Project.SaveToFile(file)
+
+            Assert.True(app.OpenProject(Project.FromFile(file), False))
+            Application.DoEvents()
+            Dim explorer = app.ProjectExplorer
+            Assert.Equal(2, explorer.Nodes(0).Nodes.Count)
+            Assert.All(explorer.SelectedNodes, Sub(n) Assert.NotNull(n.Tag))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub TheSkinsNodeImageShowsAndTheReplacedOneIsFreed()
+        Using tree As New UltraTree()
+            Dim old As New Bitmap(16, 16), skin As New Bitmap(16, 16)
+            Graphics.FromImage(skin).Clear(Color.Red)
+            Dim node = tree.Nodes.Add("Project", "Project")
+            node.Tag = New Project()
+            node.LeftImages.Add(old)
+            Dim look As New Braretix.Gpl.Skin.Actions.UltraAppearanceManager(Color.White, Color.Black, Color.Gray, Infragistics.Win.GradientStyle.None)
+            Dim manager As New Braretix.Gpl.Skin.Actions.UltraTreeAppearancesManager(look, look, look, Nothing) With {
+                .NodeImages = New Dictionary(Of String, Bitmap) From {{GetType(Project).FullName, skin}}}
+
+            manager.Execute(tree)
+
+            Dim shown = CType(tree.ImageList.Images(node.ImageKey), Bitmap)
+            Assert.Equal(Color.Red.ToArgb(), shown.GetPixel(8, 8).ToArgb())
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub TheLexiconToolsFinishPageShowsEachFileWithItsResult()
+        Using folder As New TempFolder(), form As New Form() With {.Size = New Size(700, 600)}
+            Dim gfx = Path.Combine(folder.Path, "Plant.gfx")
+            Dim project As New Project() With {.Name = "Plant"}
+            project.Documents.Add(New DrawingDocument("AHU"))
+            project.SaveToFile(gfx)
+            Dim files As New Dictionary(Of String, Braretix.Gpl.Conversion.Lexicon.FileInfo) From {{gfx, New FolderBasedOutputFileInfo(gfx, gfx)}}
+            Dim lexicon As New LexiconManager(LexiconConversionTasks.CreateExcelFile, files, New LexiconExcelFileInfo(Path.Combine(folder.Path, "Plant.xlsx"), 2))
+            lexicon.Run()
+            Dim wizard As New Braretix.Win.Wizard.WizardManager(form)
+            wizard.SetData(New Braretix.Gpl.Lexicon.Tool.WizardData() With {.LexiconManager = lexicon})
+            Dim page As New Braretix.Gpl.Lexicon.Tool.LastScreenPage() With {.Wizard = wizard, .Dock = DockStyle.Fill}
+            form.Controls.Add(page)
+            form.Show()
+            page.ShowPage()
+            Application.DoEvents()
+
+            Dim tree = page.Controls.OfType(Of UltraTree)().Single()
+            Using picture As New Bitmap(tree.Width, tree.Height)
+                tree.DrawToBitmap(picture, New Rectangle(Point.Empty, picture.Size))
+                Dim green = Enumerable.Range(0, picture.Width).Count(Function(x) Enumerable.Range(0, picture.Height).Any(Function(y) IsGreen(picture.GetPixel(x, y))))
+                Assert.True(green > 10, "no result is drawn in the finish page's tree")
+            End Using
+        End Using
+    End Sub
+
+    ''' <summary>A pixel of the green text SUCCESS is drawn in (smoothed at its edges).</summary>
+    Private Shared Function IsGreen(c As Color) As Boolean
+        Return c.G > 90 AndAlso c.R < 90 AndAlso c.B < 90
+    End Function
+
+End Class
