@@ -641,6 +641,7 @@ Namespace Infragistics.Win.UltraWinDock
                 ' The area's selected tab is shown (and so its control loaded) first.
                 Dim selected = If(area.SelectedTabIndex > 0 AndAlso area.SelectedTabIndex < area.Panes.Count, TryCast(area.Panes(area.SelectedTabIndex), DockableControlPane), Nothing)
                 If selected IsNot Nothing AndAlso open.Contains(selected) Then tabs.SelectedTab = selected.m_Page
+                If tabs.SelectedTab IsNot Nothing Then caption.Text = tabs.SelectedTab.Text
                 holder.Controls.Add(tabs)
                 holder.Controls.Add(caption)
                 Dim splitter As New Splitter()
