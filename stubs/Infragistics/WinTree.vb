@@ -441,8 +441,9 @@ Namespace Infragistics.Win.UltraWinTree
         Public Property Editor As EmbeddableEditorBase
         Public ReadOnly Property IsInEditMode As Boolean
         Public Property Tag As Object
+        ''' <summary>Edits the cell's text in the node's label editor (see UltraTree.EnterCellEditMode).</summary>
         Public Function EnterEditMode() As Boolean
-            Return False
+            Return Node.Control IsNot Nothing AndAlso Node.Control.EnterCellEditMode(Me)
         End Function
         Public Function BeginEdit() As Boolean
             Return EnterEditMode()
@@ -901,7 +902,17 @@ Namespace Infragistics.Win.UltraWinTree
         Public Function Contains(node As UltraTreeNode) As Boolean
             Return Inner.Contains(node)
         End Function
+        ''' <summary>Orders the nodes as Override.Sort asks, by Override.SortComparer (else by text), then the collections below them.</summary>
         Public Sub SortAll()
+            If Override.Sort = SortType.Ascending OrElse Override.Sort = SortType.Descending Then
+                Dim custom = Override.SortComparer
+                Dim sorted = Me.OrderBy(Function(n) n, Comparer(Of UltraTreeNode).Create(Function(a, b) If(custom Is Nothing, String.Compare(a.Text, b.Text), custom.Compare(a, b)))).ToList()
+                If Override.Sort = SortType.Descending Then sorted.Reverse()
+                For i = 0 To sorted.Count - 1
+                    If Inner(i) IsNot sorted(i) Then DirectCast(sorted(i), TreeNode).Remove() : Inner.Insert(i, sorted(i))
+                Next
+            End If
+            For Each n In Me : n.Nodes.SortAll() : Next
         End Sub
         Public Function GetEnumerator() As NodeEnumerator
             Return New NodeEnumerator(Inner.Cast(Of UltraTreeNode)())
@@ -1289,9 +1300,13 @@ Namespace Infragistics.Win.UltraWinTree
         ''' <summary>Sets the edited text on the node before raising AfterLabelEdit, as the Infragistics tree does.</summary>
         Protected Overrides Sub OnAfterLabelEdit(e As NodeLabelEditEventArgs)
             MyBase.OnAfterLabelEdit(e)
+            Dim cell = m_EditingCell
+            m_EditingCell = Nothing
+            If cell IsNot Nothing Then LabelEdit = Override.LabelEdit = DefaultableBoolean.True
             If e.CancelEdit OrElse e.Label Is Nothing Then Return
             e.CancelEdit = True
             e.Node.Text = e.Label
+            If cell IsNot Nothing Then cell.Value = e.Label : OnAfterCellExitEditMode(New AfterCellExitEditModeEventArgs(cell))
             RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs(New PropChangeInfo(Me, PropertyIds.Nodes, New PropChangeInfo(e.Node, PropertyIds.Text, Nothing))))
             RaiseEvent AfterLabelEdit(Me, New NodeEventArgs(TryCast(e.Node, UltraTreeNode)))
         End Sub
@@ -1321,11 +1336,33 @@ Namespace Infragistics.Win.UltraWinTree
         End Sub
 
         Public Property ActiveCell As UltraTreeNodeCell
+        Private m_EditingCell As UltraTreeNodeCell
+
+        ''' <summary>Raises BeforeCellEnterEditMode, then edits the cell in the node's label editor; the edited text becomes the node's text
+        ''' and the cell's value, and AfterCellExitEditMode follows.</summary>
+        Friend Function EnterCellEditMode(cell As UltraTreeNodeCell) As Boolean
+            Dim e As New BeforeCellEnterEditModeEventArgs(cell)
+            RaiseEvent BeforeCellEnterEditMode(Me, e)
+            If e.Cancel Then Return False
+            ActiveCell = cell
+            m_EditingCell = cell
+            LabelEdit = True
+            cell.Node.BeginEdit()
+            Return True
+        End Function
         Public Property HotTrackingNode As UltraTreeNode
         Public Property SelectionBehavior As SelectionBehavior
 
         Public Sub RefreshSort()
             If Sorted Then Sort()
+            Dim active = ActiveNode
+            m_Activating = True
+            Try
+                Nodes.SortAll()
+                If active IsNot Nothing AndAlso SelectedNode IsNot active Then SelectedNode = active
+            Finally
+                m_Activating = False
+            End Try
         End Sub
 
         ''' <summary>Sorts again when the collection asks for a sort; the stand-in tree sorts all its nodes at once.</summary>

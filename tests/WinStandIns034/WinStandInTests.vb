@@ -4,6 +4,11 @@ Imports System.Windows.Forms
 Imports Braretix.Gpl.Conversion.Lexicon
 Imports Braretix.Gpl.Model
 Imports Braretix.Gpl.UI
+Imports Braretix.Gpl.Model.Platforms.IP
+Imports Braretix.Gpl.UI.UIPlatforms.Common.Configuration.ObjectTree
+Imports Braretix.Gpl.UI.UIPlatforms.IP
+Imports Braretix.Network.Data
+Imports Braretix.Network.Win.ObjectTree
 Imports Infragistics.Win.UltraWinTree
 
 ''' <summary>GFX's panes, its skin's tree images and the Lexicon tool's results on the Windows Forms stand-ins, in-process under Xvfb.</summary>
@@ -41,6 +46,82 @@ Public Class WinStandInTests
             Assert.All(explorer.SelectedNodes, Sub(n) Assert.NotNull(n.Tag))
         End Using
     End Sub
+
+    <Fact>
+    Public Sub AFavoritesGroupIsNamedInItsRow()
+        Using main As New Forms.Main()
+            main.Show()
+            Dim app = MainUI(main)
+            app.CreateNewProject(False)
+            Dim favorites = AllControls(main).OfType(Of UIPlatforms.ResourceViewers.FavoritesViewer)().Single()
+            favorites.HandleToolClicked(favorites.MenuItems.Single(Function(t) t.Key = "Favorites_AddGroup"))
+            Dim row = favorites.Nodes(favorites.Nodes.Count - 1)
+            Assert.True(row.IsEditing)
+
+            favorites.Controls.OfType(Of TextBox)().Single().Text = "Pumps" ' typed into the row's editor
+            row.EndEdit(False)
+            Assert.Equal("Pumps", app.ProjectManager.Project.ResourceManager.Favorites.Groups.Last().Name.Value)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub TheResourceTreeFollowsItsSortOrder()
+        Const Flags As BindingFlags = BindingFlags.Instance Or BindingFlags.NonPublic
+        GetType(Startup.GplApplicationRuntimeManager).GetMethod("RegisterModelParts", Flags).Invoke(Startup.GplApplicationRuntimeManager.Instance, Nothing)
+        Using main As New Forms.Main()
+            main.Show()
+            Application.DoEvents()
+            Dim app = MainUI(main)
+            IPDeviceTemplateManager.Instance.ReloadTemplates()
+            app.CreateNewProject(False)
+            ' An offline REST controller of the IP Emulator model, as in the model type selector.
+            Dim device As New DynamicDevice()
+            GetType(GplApplication).GetField("m_ObjectServer", Flags).SetValue(app, device)
+            main.BeginInvoke(New MethodInvoker(
+                Sub()
+                    Dim selector = Application.OpenForms.OfType(Of Startup.DeviceModelTypeSelector)().Single()
+                    CType(selector.Controls.Find("cboModels", True).Single(), ComboBox).SelectedItem = IPDeviceTemplateManager.Instance.GetTemplateForModelType("Emulator")
+                    CType(selector.Controls.Find("OK_Button", True).Single(), Button).PerformClick()
+                End Sub))
+            app.ConnectToDevice(device, True, False, False)
+            Using tree = CType(GetType(IPUIPlatform).GetMethod("CreateResourceConfigurationManager", Flags).Invoke(app.UIPlatform, Nothing), DisplayableResourceManager),
+                  displayer = CType(GetType(IPUIPlatform).GetMethod("CreateObjectTreeDisplayer", Flags).Invoke(app.UIPlatform, Nothing), ObjectTreeDisplayer)
+                displayer.TreeManager = tree
+                displayer.Show()
+                Application.DoEvents()
+                Dim group = AllObjects(tree.DisplayableObjects).OfType(Of DisplayableResourceGroup)().First(Function(g) g.Actions.GetActionByKey(DisplayableResourceGroup.AddActionName)?.IsActionValid(g))
+                For i = 1 To 3
+                    group.Actions.GetActionByKey(DisplayableResourceGroup.AddActionName).InvokeAction(group)
+                Next
+                Application.DoEvents()
+
+                tree.SortMode = DisplayableResourceSortMode.ByIndex
+                tree.SortOrder = SortOrder.Descending
+                Dim shown = AllNodes(CType(displayer.Controls.Find("utvObjects", True).Single(), UltraTree).Nodes).Single(Function(n) n.Tag Is group).Nodes.Select(Function(n) CType(CType(n.Tag, DisplayableResource).Resource, Braretix.Gpl.Model.Configuration.ResourceUsageInfo).Index).ToList()
+                Assert.Equal(3, shown.Count)
+                Assert.Equal(shown.OrderByDescending(Function(x) x).ToList(), shown)
+                displayer.Close()
+                displayer.TreeManager = Nothing
+            End Using
+        End Using
+    End Sub
+
+    Private Shared Iterator Function AllObjects(objects As IEnumerable(Of IDisplayableObject)) As IEnumerable(Of IDisplayableObject)
+        For Each obj In objects
+            Yield obj
+            For Each child In AllObjects(obj.DisplayableObjects)
+                Yield child
+            Next
+        Next
+    End Function
+
+    Private Shared Function AllNodes(nodes As TreeNodesCollection) As IEnumerable(Of UltraTreeNode)
+        Return nodes.SelectMany(Function(n) {n}.Concat(AllNodes(n.Nodes)))
+    End Function
+
+    Private Shared Function AllControls(parent As Control) As IEnumerable(Of Control)
+        Return parent.Controls.Cast(Of Control)().SelectMany(Function(c) {c}.Concat(AllControls(c)))
+    End Function
 
     <Fact>
     Public Sub TheSkinsNodeImageShowsAndTheReplacedOneIsFreed()
