@@ -481,7 +481,7 @@ Namespace Infragistics.Win.UltraWinTree
         ''' <summary>The cell of the tree's column at <paramref name="index"/>.</summary>
         Default Public ReadOnly Property Item(index As Integer) As UltraTreeNodeCell
             Get
-                Dim columns = m_Node.Control?.ColumnSettings.RootColumnSet.Columns
+                Dim columns = m_Node.Control?.ColumnSetOf(m_Node).Columns
                 Return Item(If(columns IsNot Nothing AndAlso index < columns.Count, columns(index).Key, CStr(index)))
             End Get
         End Property
@@ -867,7 +867,7 @@ Namespace Infragistics.Win.UltraWinTree
             If t IsNot Nothing AndAlso Not t.OnNodeAdding(node) Then Return
             Inner.Insert(index, node)
             node.Attached()
-            If t IsNot Nothing AndAlso t.ColumnSettings.RootColumnSet.Columns.Count > 0 Then t.DrawMode = TreeViewDrawMode.OwnerDrawText
+            If t IsNot Nothing AndAlso t.ColumnSetOf(node).Columns.Count > 0 Then t.DrawMode = TreeViewDrawMode.OwnerDrawText
             If t IsNot Nothing Then t.OnNodeAdded(node)
         End Sub
         Public Function Insert(index As Integer, key As String, text As String) As UltraTreeNode
@@ -1389,11 +1389,18 @@ Namespace Infragistics.Win.UltraWinTree
         End Sub
         Public Event CellValueChanged As EventHandler(Of CellValueChangedEventArgs)
 
-        ''' <summary>Draws the cells of a node in the columns of the tree's column set (the first column takes the width the others leave).</summary>
+        ''' <summary>The column set a node shows: its own override's, else its level's, else the tree's root set.</summary>
+        Friend Function ColumnSetOf(node As UltraTreeNode) As UltraTreeColumnSet
+            If node.Override.ColumnSet IsNot Nothing Then Return node.Override.ColumnSet
+            If node.Level < NodeLevelOverrides.Count AndAlso NodeLevelOverrides(node.Level).ColumnSet IsNot Nothing Then Return NodeLevelOverrides(node.Level).ColumnSet
+            Return ColumnSettings.RootColumnSet
+        End Function
+
+        ''' <summary>Draws the cells of a node in the columns of its column set (the first column takes the width the others leave).</summary>
         Protected Overrides Sub OnDrawNode(e As DrawTreeNodeEventArgs)
             Dim node = TryCast(e.Node, UltraTreeNode)
-            Dim columns = ColumnSettings.RootColumnSet.Columns.Where(Function(c) c.Visible).ToList()
-            If node Is Nothing OrElse columns.Count = 0 Then e.DrawDefault = True : Return
+            Dim columns = If(node Is Nothing, New List(Of UltraTreeNodeColumn), ColumnSetOf(node).Columns.Where(Function(c) c.Visible).ToList())
+            If columns.Count = 0 Then e.DrawDefault = True : Return
             Dim widthOf = Function(c As UltraTreeNodeColumn) If(c.LayoutInfo.PreferredLabelSize.Width > 0, c.LayoutInfo.PreferredLabelSize.Width, c.Width)
             Dim x = e.Bounds.X
             Dim selected = (e.State And TreeNodeStates.Selected) <> 0

@@ -169,6 +169,29 @@ Public Class WinStandInTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub TheSearchResultsPaneShowsEachReference()
+        Using main As New Forms.Main()
+            main.Show()
+            Dim app = MainUI(main)
+            app.CreateNewProject(False)
+            Dim sheet = CType(app.ProjectManager.Project.Documents(0), DrawingDocument)
+            Dim source As New Shapes.Blocks.OutgoingTag() With {.TagName = "Supply"}
+            sheet.Shapes.Add(source)
+            sheet.Shapes.Add(New Shapes.Blocks.IncomingTag() With {.TagName = "Supply"})
+            Dim results = app.SearchResultsPane
+            results.FindOutgoingTagReferences(source)
+            Application.DoEvents()
+
+            Dim row = results.Nodes(0).Nodes.Single().Bounds
+            Using picture As New Bitmap(results.Width, results.Height)
+                results.DrawToBitmap(picture, New Rectangle(Point.Empty, picture.Size))
+                Dim inked = Enumerable.Range(row.X, picture.Width - row.X).Count(Function(x) Enumerable.Range(row.Y, row.Height).Any(Function(y) picture.GetPixel(x, y).GetBrightness() < 0.3))
+                Assert.True(inked > 20, "the reference's row is blank")
+            End Using
+        End Using
+    End Sub
+
     ''' <summary>A pixel of the green text SUCCESS is drawn in (smoothed at its edges).</summary>
     Private Shared Function IsGreen(c As Color) As Boolean
         Return c.G > 90 AndAlso c.R < 90 AndAlso c.B < 90
