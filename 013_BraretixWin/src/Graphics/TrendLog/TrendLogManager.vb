@@ -488,10 +488,12 @@ Namespace Graphics.TrendLog
         End Function
         ''' <summary>
         ''' Draws the trend log in the given control: no axes, series or view history yet, white
-        ''' background, and the control's paint, size, key and mouse events handled from here on.
+        ''' background, the configuration's default maximum point count, and the control's paint,
+        ''' size, key and mouse events handled from here on.
         ''' </summary>
         Public Sub New(ByVal control As Control)
             m_Control = control
+            m_MaximumCount = TrendLogConfig.DefaultMaximumCount
             DefaultBackColor = Color.White
             DefaultMouseMoveColor = Color.FromArgb(48, Color.SteelBlue)
             DefaultMouseMoveBorderColor = Color.SteelBlue
