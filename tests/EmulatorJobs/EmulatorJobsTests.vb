@@ -118,7 +118,7 @@ Public Class EmulatorJobsTests
             ObjectActionManager.GetActionsForObject(trend).Single(Function(a) a.Text = "View Live Trend Log...").InvokeAction(trend)
             Dim view = System.Windows.Forms.Application.OpenForms.OfType(Of Braretix.Gpl.UI.Forms.TrendLogView)().Single()
             Dim watch = session.App.ProjectManager.Project.WatchList.GetPointFromVariableName("Sum")
-            Assert.True(EmulatorGfxSession.WaitFor(Function() debugger.GetDebugPointValue(add.OutputPorts(0))?.NumericValue = 7.75 AndAlso watch.LastValueReceived = 7.75F AndAlso trended.Contains(7.75) AndAlso view.TrendLogManager.Series(0).Count > 0, 30),
+            Assert.True(EmulatorGfxSession.WaitFor(Function() debugger.GetDebugPointValue(add.OutputPorts(0))?.NumericValue = 7.75 AndAlso watch.LastValueReceived = 7.75F AndAlso trended.Contains(7.75) AndAlso view.TrendLogManager.Series(0).Count > 1, 30),
                         String.Join(Environment.NewLine, session.Dialogs))
             EmulatorGfxSession.WaitFor(Function() False, 3) ' the session goes on
             Assert.True(debugger.Active)

@@ -5,9 +5,10 @@ Namespace Graphics.TrendLog
     #Region " Fields "
     ''' <summary>
     ''' X stores seconds elapsed since this date, as a Single. Changing it moves every existing
-    ''' point. For example, 90 minutes after it gives X = 5400.
+    ''' point. For example, 90 minutes after it gives X = 5400. It starts at the time the class is
+    ''' first used, so times near the present keep a fine X.
     ''' </summary>
-    Public Shared StartDateValue As DateTime
+    Public Shared StartDateValue As DateTime = Date.Now
     ''' <summary>
     ''' The separators are read once, from the culture that is current when the class is first used.
     ''' </summary>
