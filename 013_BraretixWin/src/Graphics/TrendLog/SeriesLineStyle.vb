@@ -13,14 +13,15 @@ Public Enum SeriesLineStyle
     [Step]
 
     ''' <summary>
-    ''' Other names the series' callers use: a solid, continuous, dotted or pointed line is drawn
-    ''' as a Line, marks and points alone as None (the point markers only).
+    ''' Other names the series' callers use: a solid, continuous, dotted or pointed line and the
+    ''' line joining the marks of the live trend log (drawn without point markers) are drawn as a
+    ''' Line, points alone as None (the point markers only).
     ''' </summary>
     Solid = Line
     ContinousLine = Line
     DotLine = Line
     LineAndPoint = Line
-    Marks = None
+    Marks = Line
     Point = None
 
 End Enum
