@@ -246,15 +246,15 @@ Public Class ScheduleEffectivePeriodManager
                 Case NameOf(DayGraphicLinker.Day), NameOf(DayGraphicLinker.Month), NameOf(DayGraphicLinker.Year)
                     ' The linker's property name is reused as the DateInfo property name through
                     ' reflection. DayGraphicLinker and DateInfo must therefore keep identical Day,
-                    ' Month and Year names with compatible value types; a mismatch only fails at
-                    ' run time with MissingMethodException.
+                    ' Month and Year names; the linker's menu value is passed as the Integer that
+                    ' DateInfo holds (an enum argument fails with MissingMethodException).
                     GetType(DateInfo).InvokeMember(e.PropertyName,
                                                    Reflection.BindingFlags.SetProperty Or
                                                    Reflection.BindingFlags.Public Or
                                                    Reflection.BindingFlags.Instance,
                                                    Nothing,
                                                    Schedule.EffectivePeriod.StartDate,
-                                                   New Object() {e.NewPropertyValue})
+                                                   New Object() {CInt(e.NewPropertyValue)})
 
             End Select
         End If
@@ -271,7 +271,7 @@ Public Class ScheduleEffectivePeriodManager
                                                    Reflection.BindingFlags.Instance,
                                                    Nothing,
                                                    Schedule.EffectivePeriod.EndDate,
-                                                   New Object() {e.NewPropertyValue})
+                                                   New Object() {CInt(e.NewPropertyValue)})
 
             End Select
         End If
