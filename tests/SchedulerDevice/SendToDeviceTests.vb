@@ -1,0 +1,50 @@
+Imports System.Net
+Imports System.Net.Sockets
+Imports System.Windows.Forms
+Imports Braretix.Network.Data.Bacnet
+Imports Braretix.Scheduler.Model.Data.Bacnet
+Imports Braretix.Scheduler.Model.Enums
+
+''' <summary>
+''' The Scheduler (part 011) on the BCP stand-in's Controller1: an effective period set as the Effective Period page's Start
+''' Period combos set it and a calendar entry are sent to the device by the platform and read back from it.
+''' </summary>
+Public Class SendToDeviceTests
+
+    <Fact>
+    Public Sub EffectivePeriodAndCalendarEntrySentToTheControllerAreReadBack()
+        Dim listener As New TcpListener(IPAddress.Loopback, 0)
+        listener.Start()
+        Dim port As Integer = CType(listener.LocalEndpoint, IPEndPoint).Port
+        listener.Stop()
+        Dim exe As String = Path.GetFullPath(Path.Combine(ProgramRun.Beside(""), "..", "..", "..", "stubs", "BcpServer", "bin", "Debug", "BcpServer.exe"))
+        Dim standIn = Process.Start(New ProcessStartInfo("mono", """" & exe & """ --port " & port) With {.UseShellExecute = False, .RedirectStandardOutput = True})
+        standIn.StandardOutput.ReadLine()
+        Braretix.Scheduler.SchedulerApplicationRuntimeManager.InitializeDll(New String() {}, True)
+        Try
+            Using server As New BacnetObjectServer() With {.AutoLoadNetworkTree = True}, form As New Braretix.Scheduler.Main()
+                server.Open(New IPEndPoint(IPAddress.Loopback, port), "admin", "admin")
+                form.Show()
+                Application.DoEvents()
+                Dim app = Braretix.Scheduler.SchedulerApplication.Instance
+                app.ConnectToDevice(server.Networks("BACnet").DeviceFolders("Floor 1").Devices("Controller1"), False, False, False)
+                Application.DoEvents()
+                Dim platform = app.PlatForm
+
+                app.ScheduleManager.ScheduleEffectiveDateRangeManager.CalendarEntryManager.DateTimeDateRangeStart.SetDate(New Date(2026, 12, 1))
+                platform.DataManager.Calendars(0).CalendarEntries.Add(New BacnetCalendarEntry(New BacnetDateInfo(New Date(2026, 12, 30))))
+                platform.WriteDataToDevice(DataCheckResults.NothingChanged)
+
+                platform.DataManager.Clear()
+                platform.ReadDataFromDevice()
+                Dim start = platform.DataManager.Schedules(0).EffectivePeriod.StartDate
+                Assert.Equal({1, 12, 2026 - 1900}, {start.Day, start.Month, start.Year})
+                Assert.Equal(New Date(2026, 12, 30), platform.DataManager.Calendars(0).CalendarEntries.Single().Date.ToSystemDate())
+            End Using
+        Finally
+            Braretix.Scheduler.SchedulerApplication.Instance?.Dispose()
+            standIn.Kill()
+        End Try
+    End Sub
+
+End Class
