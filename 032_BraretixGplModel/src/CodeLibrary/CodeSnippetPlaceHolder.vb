@@ -148,6 +148,9 @@ Namespace CodeLibrary
       MyBase.New(info, context)
       m_ResourceRelations = New List(Of ResourceRelationship)
       m_BindingStrings = New List(Of String)
+      ' The context the snippet is read in (a file's, or the clipboard's injected one): inserting the snippet completes it.
+      m_SnippetStreamingContext = TryCast(context.Context, DeserializationStreamingContext)
+      If m_SnippetStreamingContext Is Nothing Then DeserializationStreamingContextInjectionMonitor.TryGetDeserializationStreamingContext(m_SnippetStreamingContext)
     End Sub
 
 #End Region
