@@ -7,11 +7,11 @@ Imports Braretix.Gpl.UI
 Imports Braretix.Gpl.UI.Panes.CodeLibrary
 Imports Braretix.Network.Data
 
-''' <summary>GFX's (038) code library: a selection saved as a snippet into a chosen folder and inserted on another sheet.</summary>
+''' <summary>GFX's (038) code library: a selection saved as a snippet into a chosen folder, inserted on another sheet, exported and imported again.</summary>
 Public Class CodeLibrarySnippetTests
 
     <Fact>
-    Public Sub ASelectionSavedIntoAChosenFolderIsInsertedOnAnotherSheet()
+    Public Sub ASnippetSavedIntoAChosenFolderIsInsertedExportedAndImported()
         Using main As New Forms.Main()
             main.Show()
             Application.DoEvents()
@@ -52,16 +52,67 @@ Public Class CodeLibrarySnippetTests
             controller.SaveSelectionAsCodeSnippet()
 
             Dim saved = CType(folder.Nodes(name), CodeLibrarySnippetLink)
+            Dim exported = Path.Combine(Path.GetTempPath(), name & Braretix.Gpl.Info.Odm.OdmInfo.CodeSnippetSaveExtensions)
             Try
                 Assert.True(File.Exists(saved.Path))
                 app.ProjectManager.ActivateDocument(second)
                 app.CopyManager.AddCodeSnippetInDrawing(CType(app.ProjectManager.ActiveDocument, Documents.DrawingDocumentController), saved.Snippet, System.Drawing.Point.Empty, False, False)
                 Assert.Single(second.GetShapesOfType(GetType(Shapes.Blocks.Hysteresis), False))
-            Finally
+
+                ' The Code Library pane exports the selected snippet to a file, then imports that file into the folder again.
+                Dim pane = app.CodeLibraryManager
+                SelectNode(pane, saved)
+                AnswerFileDialog(exported)
+                PaneAction(pane, "ExportToFile")
+                Assert.True(File.Exists(exported))
                 File.Delete(saved.Path)
+                saved.Remove()
+                SelectNode(pane, folder)
+                AnswerFileDialog(exported)
+                PaneAction(pane, "AddCodeSnippetFromFile")
+                saved = CType(folder.Nodes(name), CodeLibrarySnippetLink)
+                Assert.True(File.Exists(saved.Path))
+                Assert.Single(saved.Snippet.Snippet.OfType(Of Shapes.Blocks.Hysteresis)())
+            Finally
+                If saved IsNot Nothing AndAlso File.Exists(saved.Path) Then File.Delete(saved.Path)
+                If File.Exists(exported) Then File.Delete(exported)
                 folder.Remove()
             End Try
         End Using
     End Sub
+
+    Private Shared Sub SelectNode(pane As CodeLibraryManager, libraryNode As CodeLibraryNode)
+        Dim tree = CType(pane.Controls.Find("treeView", True).Single(), Infragistics.Win.UltraWinTree.UltraTree)
+        Dim found = CType(GetType(CodeLibraryManager).GetMethod("GetTreeNodeFromLibraryNode", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(pane, {libraryNode, tree.Nodes}), Infragistics.Win.UltraWinTree.UltraTreeNode)
+        tree.SelectedNodes.Clear()
+        found.Selected = True
+    End Sub
+
+    Private Shared Sub PaneAction(pane As CodeLibraryManager, name As String)
+        GetType(CodeLibraryManager).GetMethod(name, BindingFlags.Instance Or BindingFlags.NonPublic, Nothing, Type.EmptyTypes, Nothing).Invoke(pane, Nothing)
+    End Sub
+
+    ' The next (modal) file dialog gets the file name typed into its name box and its Save or Open button clicked.
+    Private Shared Sub AnswerFileDialog(fileName As String)
+        Dim timer As New Timer With {.Interval = 100}
+        AddHandler timer.Tick,
+            Sub()
+                Dim dialog = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(f) AllControls(f).OfType(Of Button)().Any(Function(b) IsSaveOrOpen(b)))
+                If dialog Is Nothing Then Return
+                timer.Stop()
+                AllControls(dialog).OfType(Of ComboBox)().First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = fileName
+                AllControls(dialog).OfType(Of Button)().First(Function(b) IsSaveOrOpen(b)).PerformClick()
+            End Sub
+        timer.Start()
+    End Sub
+
+    Private Shared Function IsSaveOrOpen(button As Button) As Boolean
+        Dim text = button.Text.Replace("&", "")
+        Return text = "Save" OrElse text = "Open"
+    End Function
+
+    Private Shared Function AllControls(control As Control) As IEnumerable(Of Control)
+        Return {control}.Concat(control.Controls.OfType(Of Control)().SelectMany(Function(c) AllControls(c)))
+    End Function
 
 End Class
