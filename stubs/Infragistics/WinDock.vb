@@ -204,7 +204,7 @@ Namespace Infragistics.Win.UltraWinDock
         End Property
         Public ReadOnly Property DockAreaPane As DockAreaPane
             Get
-                Dim p = m_Parent
+                Dim p As DockablePaneBase = Me
                 While p IsNot Nothing AndAlso Not TypeOf p Is DockAreaPane
                     p = p.m_Parent
                 End While
@@ -641,6 +641,7 @@ Namespace Infragistics.Win.UltraWinDock
                 ' The area's selected tab is shown (and so its control loaded) first.
                 Dim selected = If(area.SelectedTabIndex > 0 AndAlso area.SelectedTabIndex < area.Panes.Count, TryCast(area.Panes(area.SelectedTabIndex), DockableControlPane), Nothing)
                 If selected IsNot Nothing AndAlso open.Contains(selected) Then tabs.SelectedTab = selected.m_Page
+                If tabs.SelectedTab IsNot Nothing Then caption.Text = tabs.SelectedTab.Text
                 holder.Controls.Add(tabs)
                 holder.Controls.Add(caption)
                 Dim splitter As New Splitter()
