@@ -37,6 +37,8 @@ Partial Public NotInheritable Class ObjectServerCreator
         If network Is Nothing Then
             Throw New ArgumentException(String.Format("The LNS network '{0}' does not exist.", networkName))
         End If
+        ' The network keeps the interface and management mode its LNS database holds for it.
+        CType(network, LnsNetwork).KeepExistingConnectionProperties = True
         network.Open()
 
         Return New ConnectionContext(server, network, Nothing)

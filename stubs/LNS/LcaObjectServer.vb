@@ -327,6 +327,7 @@ Namespace Echelon.LNS.Interop
                 If file.Length < StartPosition + bytes.Length Then ReDim Preserve file(StartPosition + bytes.Length - 1)
                 Array.Copy(bytes, 0, file, StartPosition, bytes.Length)
                 device.Files(FileIndex) = file
+                LnsStandInDatabase.SaveFile(device, FileIndex, file)
             Next
         End Sub
 

@@ -3,7 +3,8 @@
 ' variable or LnsStandIn.xml beside the program:
 '   <LnsDatabase>
 '     <NetworkInterface name="LON1"/>
-'     <Network name="Plant"> <Channel name="Channel 1"/>
+'     <Network name="Plant" interface="LON1" mgmtMode="0">   (the system's network interface and mode: 0 on-net, 1 off-net)
+'       <Channel name="Channel 1"/>
 '       <Subsystem name="Floor 1">            (subsystems nest)
 '         <Device name="Dev1" subnet="1" node="2" neuronId="04A1B2C3D4E5" programId="9000010600040401"
 '                 state="4" commissioned="true" template="Dev1Template" hostSelect="0">
@@ -18,6 +19,7 @@
 '     </Network>
 '   </LnsDatabase>
 ' Devices sharing a template name share one device template (the first device's interface).
+' A file written to a device by file transfer is written back to its File element of the database.
 Imports System.Globalization
 Imports System.Xml.Linq
 
@@ -27,6 +29,8 @@ Namespace Echelon.LNS.Interop
 
         Private Sub New()
         End Sub
+
+        Private Shared s_LoadedPath As String
 
         Friend Shared ReadOnly Property DatabasePath As String
             Get
@@ -40,12 +44,14 @@ Namespace Echelon.LNS.Interop
         Friend Shared Sub Load(path As String, networks As LcaCollection(Of LcaNetwork), interfaces As LcaCollection(Of LcaNetworkInterface))
             If networks.Count > 0 OrElse Not IO.File.Exists(path) Then Return
             Dim root As XElement = XDocument.Load(path).Root
+            s_LoadedPath = path
             For Each element As XElement In root.Elements("NetworkInterface")
                 interfaces.Append(New LcaNetworkInterface With {.Name = Text(element, "name")})
             Next
             For Each element As XElement In root.Elements("Network")
                 Dim network As LcaNetwork = networks.Append(New LcaNetwork With {.Name = Text(element, "name")})
-                Dim system As LcaSystem = network.Systems.Append(New LcaSystem With {.Name = network.Name})
+                Dim system As LcaSystem = network.Systems.Append(New LcaSystem With {.Name = network.Name, .MgmtMode = CShort(Number(element, "mgmtMode"))})
+                If interfaces.Contains(Text(element, "interface")) Then system.NetworkServiceDevice.NetworkInterface = interfaces(Text(element, "interface"))
                 For Each channel As XElement In element.Elements("Channel")
                     network.Channels.Append(New LcaChannel With {.Name = Text(channel, "name")})
                 Next
@@ -129,6 +135,21 @@ Namespace Echelon.LNS.Interop
                 .LonMarkMemberIndex = memberIndex,
                 .Value = value}
         End Function
+
+        ''' <summary>Writes a device's file to its File element in the database file it was loaded from.</summary>
+        Friend Shared Sub SaveFile(device As LcaAppDevice, index As Integer, file As Byte())
+            If s_LoadedPath Is Nothing Then Return
+            Dim document As XDocument = XDocument.Load(s_LoadedPath)
+            Dim deviceElement As XElement = document.Descendants("Device").FirstOrDefault(Function(e) Text(e, "name") = device.Name AndAlso Text(e, "neuronId") = device.NeuronId)
+            If deviceElement Is Nothing Then Return
+            Dim fileElement As XElement = deviceElement.Elements("File").FirstOrDefault(Function(e) Number(e, "index") = index)
+            If fileElement Is Nothing Then
+                fileElement = New XElement("File", New XAttribute("index", index))
+                deviceElement.Add(fileElement)
+            End If
+            fileElement.SetAttributeValue("value", BitConverter.ToString(file).Replace("-", ""))
+            document.Save(s_LoadedPath)
+        End Sub
 
         Private Shared Function Text(element As XElement, name As String) As String
             Dim attribute As XAttribute = element.Attribute(name)
