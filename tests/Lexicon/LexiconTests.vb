@@ -2,7 +2,7 @@ Imports Braretix.Gpl.Conversion.Lexicon
 Imports Braretix.Gpl.Model
 Imports Braretix.Gpl.Model.Shapes.Blocks
 
-''' <summary>The lexicon engine: a workbook created from a project, filled in and used to translate it.</summary>
+''' <summary>The lexicon engine: a workbook created from a BACnet controller's project, filled in and used to translate it.</summary>
 Public Class LexiconTests
 
     <Fact>
@@ -14,6 +14,8 @@ Public Class LexiconTests
             Dim sheet As New DrawingDocument("AHU")
             sheet.Shapes.Add(New OutgoingTag() With {.TagName = "Supply temperature"})
             project.Documents.Add(sheet)
+            ' A project of a BACnet controller, as GFX saves it (BacnetPlatform.SaveExternalProjectFiles): the lexicon engine opens it on a free device of that model.
+            project.Properties.CustomProperties.WriteProperty("DeviceModelType", "Controller")
             project.SaveToFile(gfx)
 
             Dim creation As New LexiconManager(LexiconConversionTasks.CreateExcelFile, Files(gfx, gfx), New LexiconExcelFileInfo(book, 2))

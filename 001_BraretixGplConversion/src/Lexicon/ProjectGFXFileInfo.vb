@@ -147,6 +147,8 @@ Namespace Lexicon
             ElseIf BacnetDeviceTemplateManager.Instance.GetTemplateForModelType(modelType) IsNot Nothing Then
                 Dim device As New BacnetDevice
                 device.SetModelType(modelType)
+                ' No BCP server holds this device: a closed connection of its own (as the IP branch's device has) is the one its platform tracks.
+                device.AddService(New DynamicDevice())
                 devicePlatform = New Braretix.Gpl.Model.Platforms.Bacnet.BacnetPlatform(device, Nothing)
             ElseIf ShortStackDeviceTemplateManager.Instance.GetTemplateForModelType(modelType) IsNot Nothing Then
                 Dim device As New AXDevice(Nothing)
