@@ -224,7 +224,13 @@ Public Class LastScreenPage
 #End Region
 
     Private Sub UltraTree1_MouseClick(sender As Object, e As Windows.Forms.MouseEventArgs) Handles UltraTree1.MouseClick
-
+        ' The file rows (their Tag the file, LoadResults) carry the "Details" link: it shows that file's result.
+        Dim file = TryCast(UltraTree1.GetNodeFromPoint(e.Location)?.Tag, FileInfo)
+        If file IsNot Nothing Then
+            Using dialog As New FileResultDisplay With {.File = file}
+                dialog.ShowDialog(Me)
+            End Using
+        End If
     End Sub
 
     Private Sub UltraTree1_MouseEnterElement(sender As Object, e As Infragistics.Win.UIElementEventArgs) Handles UltraTree1.MouseEnterElement
