@@ -15,6 +15,8 @@ Public Class ProjectConversionTests
         Dim block As New SimpleCompositeBlock()
         sheet.Shapes.Add(block)
         project.Documents.Add(sheet)
+        ' A BACnet controller's project, as GFX saves it: converted on a free device of that model.
+        project.Properties.CustomProperties.WriteProperty("DeviceModelType", "Controller")
         Dim port = block.CreateExportedInput("Supply", PortType.Numeric, Point.Empty, False)
         port.Format = New EngineeringUnitsFormat(EngineeringUnits.DegreesCelsius)
 

@@ -55,6 +55,8 @@ Namespace Gfx
             ElseIf Model.Platforms.Bacnet.BacnetDeviceTemplateManager.Instance.GetTemplateForModelType(deviceModelType) IsNot Nothing Then
                 Dim bacnetDevice As Network.Data.Bacnet.BacnetDevice = New Network.Data.Bacnet.BacnetDevice()
                 bacnetDevice.SetModelType(deviceModelType)
+                ' No BCP server holds this device: a closed connection of its own (as the IP branch's device has) is the one its platform tracks.
+                bacnetDevice.AddService(New Network.Data.DynamicDevice())
                 devicePlatform = New Model.Platforms.Bacnet.BacnetPlatform(bacnetDevice, Nothing)
             ElseIf Model.Platforms.ShortStack.ShortStackDeviceTemplateManager.Instance.GetTemplateForModelType(deviceModelType) IsNot Nothing Then
                 Dim ssDevice As Network.Data.Lon.AX.AXDevice = New Network.Data.Lon.AX.AXDevice(Nothing)
