@@ -312,6 +312,8 @@ Namespace Edit.Images
         End Sub
 
         Public Sub Print(ByVal g As System.Drawing.Graphics, ByVal logicRegion As Rectangle, ByVal printPercent As Single, ByVal drawGrid As Boolean, ByVal translateLocation As PointF)
+            ' A printer's own manager (Print Project) has painted nothing yet, so its links are routed here.
+            m_Manager.MakeLinks(g)
             Dim state = g.Save()
             g.TranslateTransform(translateLocation.X, translateLocation.Y)
             g.ScaleTransform(printPercent, printPercent)
@@ -326,11 +328,19 @@ Namespace Edit.Images
                     g.DrawLine(Pens.Gainsboro, logicRegion.Left, y, logicRegion.Right, y)
                 Next
             End If
-            For Each item As Shape In m_Manager.Shapes
-                item.Paint(g, False, False, False)
-            Next
-            For Each item As Link In m_Manager.Links
-                item.Paint(g, m_Manager.Shapes, False, False, False)
+            ' libgdiplus joins a block's body to the clip on a bitmap over both (at most 256 KB, some 2 million logic
+            ' points), so the page is painted in tiles of 1000 logic units, each with the blocks that reach into it.
+            For tileX = logicRegion.Left To logicRegion.Right - 1 Step 1000
+                For tileY = logicRegion.Top To logicRegion.Bottom - 1 Step 1000
+                    Dim tile = Rectangle.Intersect(logicRegion, New Rectangle(tileX, tileY, 1000, 1000))
+                    g.SetClip(tile)
+                    For Each item As Shape In m_Manager.Shapes
+                        If item.GetBounds().IntersectsWith(tile) Then item.Paint(g, False, False, False)
+                    Next
+                    For Each item As Link In m_Manager.Links
+                        item.Paint(g, m_Manager.Shapes, False, False, False)
+                    Next
+                Next
             Next
             g.Restore(state)
         End Sub
