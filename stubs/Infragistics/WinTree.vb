@@ -250,7 +250,18 @@ Namespace Infragistics.Win.UltraWinTree
         Public Property SelectionType As SelectType
         Public Property Sort As SortType
         Public Property SortComparer As IComparer
+        Private m_NodeStyle As NodeStyle
+        ''' <summary>Told when NodeStyle changes (a node's override tells its tree, which shows check boxes then).</summary>
+        Friend Changed As Action
         Public Property NodeStyle As NodeStyle
+            Get
+                Return m_NodeStyle
+            End Get
+            Set(value As NodeStyle)
+                m_NodeStyle = value
+                If Changed IsNot Nothing Then Changed()
+            End Set
+        End Property
         Public Property ShowExpansionIndicator As ShowExpansionIndicator
         Public Property NodeDoubleClickAction As NodeDoubleClickAction
         Public Property HotTracking As DefaultableBoolean
@@ -507,6 +518,7 @@ Namespace Infragistics.Win.UltraWinTree
             m_Nodes = New TreeNodesCollection(Me)
             LeftImages.Changed = AddressOf UpdateImage
             Override.NodeAppearance = New NodeImageAppearance() With {.Changed = AddressOf UpdateImage}
+            Override.Changed = Sub() If Control IsNot Nothing Then Control.ApplyOverride()
             Cells = New CellsCollection(Me)
         End Sub
         Public Sub New(key As String)
@@ -1210,9 +1222,10 @@ Namespace Infragistics.Win.UltraWinTree
             ApplyOverride()
         End Sub
 
-        Private Sub ApplyOverride()
+        ''' <summary>A Windows Forms tree shows check boxes on all nodes or none: on all when the tree's or a root node's style has them.</summary>
+        Friend Sub ApplyOverride()
             LabelEdit = Override.LabelEdit = DefaultableBoolean.True
-            CheckBoxes = Override.NodeStyle = NodeStyle.CheckBox OrElse Override.NodeStyle = NodeStyle.CheckBoxTriState
+            CheckBoxes = {Override}.Concat(Nodes.Select(Function(n) n.Override)).Any(Function(o) o.NodeStyle = NodeStyle.CheckBox OrElse o.NodeStyle = NodeStyle.CheckBoxTriState)
             If Override.Sort = SortType.Ascending Then Sorted = True
         End Sub
 
