@@ -1206,6 +1206,12 @@ Public Class ObjectTreeDisplayer
             End If
         End If
 
+        ' The removed object and its descendants are no longer in error.
+        For Each inError As IDisplayableObject In m_ObjectsInError.Keys.ToList()
+            Dim errorNode As UltraTreeNode = GetNodeFromObject(inError)
+            If errorNode Is node OrElse (errorNode IsNot Nothing AndAlso node.IsAncestorOf(errorNode)) Then m_ObjectsInError.Remove(inError)
+        Next
+
         ' Remove the node.
         node.Remove()
 

@@ -157,7 +157,8 @@ Public Enum ResourceMode
 
     ''' <summary>
     ''' Modes the IP resources name. No file settles their values: each takes its own multiple of
-    ''' 2 ^ 11, so none sets a bit of the modes above.
+    ''' 2 ^ 11, so none sets a bit of the modes above. The levels the BACnet value objects name
+    ''' together are the allocation flags alone, so these objects are added up to their template's count.
     ''' </summary>
     Advanced                        = 1 * 2 ^ 11
     AlarmingClient                  = 2 * 2 ^ 11
@@ -184,11 +185,11 @@ Public Enum ResourceMode
     IPNetwork                       = 23 * 2 ^ 11
     Include                         = 24 * 2 ^ 11
     IsWriteableViaInputPortSet      = 25 * 2 ^ 11
-    LevelFive                       = 26 * 2 ^ 11
-    LevelFour                       = 27 * 2 ^ 11
-    LevelOne                        = 28 * 2 ^ 11
-    LevelThree                      = 29 * 2 ^ 11
-    LevelTwo                        = 30 * 2 ^ 11
+    LevelFive                       = MultipleIndexes Or MultipleResources Or SharingAllowed Or InactiveAllowed
+    LevelFour                       = MultipleIndexes Or MultipleResources Or SharingAllowed Or InactiveAllowed
+    LevelOne                        = MultipleIndexes Or MultipleResources Or SharingAllowed Or InactiveAllowed
+    LevelThree                      = MultipleIndexes Or MultipleResources Or SharingAllowed Or InactiveAllowed
+    LevelTwo                        = MultipleIndexes Or MultipleResources Or SharingAllowed Or InactiveAllowed
     Master                          = 31 * 2 ^ 11
     NoHardware                      = 32 * 2 ^ 11
     Normal                          = 33 * 2 ^ 11
@@ -235,15 +236,16 @@ Public Enum ResourceMode
     ''' <summary>
     ''' Modes the platform plug-ins (EnOcean, NLight, ByteLight) name. No file settles their values:
     ''' Discrete and Sensor, which are added together, take the last numbers of the field; the others
-    ''' set the sign bit, which no other mode uses, beside a number of the field.
+    ''' set the sign bit, which no other mode uses, beside a number of the field. The ByteLight group's
+    ''' and the nLight channel's modes let them stay in the project unused.
     ''' </summary>
     Discrete                        = 62 * 2 ^ 11
     Sensor                          = 63 * 2 ^ 11
     BACnetIP1                       = -2 ^ 31 + 1 * 2 ^ 11
     BACnetMSTP1                     = -2 ^ 31 + 2 * 2 ^ 11
     Executable                      = -2 ^ 31 + 3 * 2 ^ 11
-    Exportable                      = -2 ^ 31 + 4 * 2 ^ 11
-    MultiChannel                    = -2 ^ 31 + 5 * 2 ^ 11
+    Exportable                      = -2 ^ 31 + 4 * 2 ^ 11 Or InactiveAllowed
+    MultiChannel                    = -2 ^ 31 + 5 * 2 ^ 11 Or InactiveAllowed
     Named                           = -2 ^ 31 + 6 * 2 ^ 11
     Network                         = -2 ^ 31 + 7 * 2 ^ 11
     Monitor                         = -2 ^ 31 + 8 * 2 ^ 11 Or InactiveAllowed

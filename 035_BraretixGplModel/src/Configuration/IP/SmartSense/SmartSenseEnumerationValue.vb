@@ -146,6 +146,8 @@ Namespace Configuration.IP.SmartSense
         Protected Overrides Sub InternalSetupValue()
             MyBase.InternalSetupValue()
             If Enumeration IsNot Nothing Then
+                ' The holder finds the project (and so its enumeration) through the value that holds it.
+                Enumeration.Value.SetOwner(Enumeration)
                 Enumeration.Value.SetupComponent()
             End If
         End Sub

@@ -299,7 +299,10 @@ Namespace Model.Configuration.IP.EnOcean
             Me.m_EnumerationValues = Nothing
             ' Because m_ManualChange is set, clearing RepeatTime here does not run
             ' OnRepeatTimeChanged. CreatePoints below rebuilds the points instead.
+            ' The old type's choices are gone, so the cleared value is not checked against them.
+            Me.PropertyValidatorsEnabled = False
             Me.RepeatTime.Value = Nothing
+            Me.PropertyValidatorsEnabled = True
             Me.SetDisplayableProperties(True)
             Me.CreatePoints()
         End Sub
@@ -482,7 +485,7 @@ Namespace Model.Configuration.IP.EnOcean
                 Loop While point.Id.Value = 0
             End If
         End Sub
-        Private Function OnQueryEnumMembers(prop As ObjectProperty) As List(Of PropertyEnumMember)
+        Protected Function OnQueryEnumMembers(prop As ObjectProperty) As List(Of PropertyEnumMember)
             ' An empty list means the current device type offers no RepeatTime choices (the editor lists what it gets).
             If Me.m_EnumerationValues Is Nothing Then
                 Return New List(Of PropertyEnumMember)
