@@ -160,7 +160,7 @@ Public Enum ResourceMode
     ''' 2 ^ 11, so none sets a bit of the modes above. The levels the BACnet value objects name
     ''' together are the allocation flags alone, so these objects are added up to their template's count.
     ''' </summary>
-    Advanced                        = 1 * 2 ^ 11
+    Advanced                        = 1 * 2 ^ 11 Or InactiveAllowed
     AlarmingClient                  = 2 * 2 ^ 11
     All                             = 3 * 2 ^ 11 Or InactiveAllowed
     AllModes                        = 4 * 2 ^ 11
@@ -228,7 +228,7 @@ Public Enum ResourceMode
     ''' multiples of 2 ^ 11.
     ''' </summary>
     SolidState                      = 57 * 2 ^ 11
-    OnlyOne                         = 58 * 2 ^ 11
+    OnlyOne                         = 58 * 2 ^ 11 Or InactiveAllowed
     ShownInBOM                      = 59 * 2 ^ 11
     BacnetMstp                      = 60 * 2 ^ 11 Or InactiveAllowed
     Modbus                          = 61 * 2 ^ 11
@@ -236,8 +236,9 @@ Public Enum ResourceMode
     ''' <summary>
     ''' Modes the platform plug-ins (EnOcean, NLight, ByteLight) name. No file settles their values:
     ''' Discrete and Sensor, which are added together, take the last numbers of the field; the others
-    ''' set the sign bit, which no other mode uses, beside a number of the field. The ByteLight group's
-    ''' and the nLight channel's modes let them stay in the project unused.
+    ''' set the sign bit, which no other mode uses, beside a number of the field. The modes of the devices
+    ''' and groups the user adds in the resource tree (EnOcean, M-Bus, ByteLight, nLight, BLE room device)
+    ''' let them stay in the project unused.
     ''' </summary>
     Discrete                        = 62 * 2 ^ 11
     Sensor                          = 63 * 2 ^ 11
@@ -249,7 +250,7 @@ Public Enum ResourceMode
     Named                           = -2 ^ 31 + 6 * 2 ^ 11
     Network                         = -2 ^ 31 + 7 * 2 ^ 11
     Monitor                         = -2 ^ 31 + 8 * 2 ^ 11 Or InactiveAllowed
-    Unique                          = -2 ^ 31 + 9 * 2 ^ 11
+    Unique                          = -2 ^ 31 + 9 * 2 ^ 11 Or InactiveAllowed
     Use                             = -2 ^ 31 + 10 * 2 ^ 11
     Managed                         = -2 ^ 31 + 11 * 2 ^ 11
 

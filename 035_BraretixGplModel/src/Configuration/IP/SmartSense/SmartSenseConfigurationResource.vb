@@ -394,6 +394,7 @@ Namespace Configuration.IP.SmartSense
         ''' Bumped on each value change in OnResourcePropertyChanged and exposed through
         ''' ISmartSenseCompilableCrcDataProvider.ConfigurationRevisionNumber.
         ''' </summary>
+        <NonSerialized>
         Private ReadOnly m_ConfigurationRevison As New RevisionCounter With {.AllowAutomaticReset = UInteger.MaxValue}
 #End Region
 

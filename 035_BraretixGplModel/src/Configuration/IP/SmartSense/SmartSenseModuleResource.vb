@@ -506,6 +506,7 @@ Namespace Configuration.IP.SmartSense
 
 #Region "Custom export"
 
+        <NonSerialized>
         Private m_CompilableDataXmlWrittingMonitor As New ConcurrentExecutionScopeMonitor
         Private ReadOnly Property CompilableDataXmlWrittingMonitor As ConcurrentExecutionScopeMonitor
             Get
@@ -517,6 +518,7 @@ Namespace Configuration.IP.SmartSense
                 Return CompilableDataXmlWrittingMonitor.CurrentlyWithinScope
             End Get
         End Property
+        <NonSerialized>
         Private m_ConfigurationRevison As New Braretix.Shared.Configuration.RevisionCounter With {.AllowAutomaticReset = UInteger.MaxValue}
         Public ReadOnly Property ConfigurationRevison As Braretix.Shared.Configuration.RevisionCounter
             Get

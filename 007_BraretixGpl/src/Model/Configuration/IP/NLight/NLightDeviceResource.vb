@@ -16,6 +16,7 @@ Namespace Model.Configuration.IP.NLight
     <Serializable()>
     <Description("nLight Device")>
     <ResourceConfigurationInfo("NLightDevice")>
+    <DefaultResourceMode(ResourceMode.MultipleIndexesAndResources Or ResourceMode.InactiveAllowed)>
     <ResourceBlockInfo(GetType(NLightDevice))>
     <ObjectXmlReaderAttribute(GetType(NLightDeviceResourceXmlReader))>
     Public Class NLightDeviceResource
