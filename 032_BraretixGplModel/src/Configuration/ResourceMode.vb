@@ -157,8 +157,7 @@ Public Enum ResourceMode
 
     ''' <summary>
     ''' Modes the IP resources name. No file settles their values: each takes its own multiple of
-    ''' 2 ^ 11, so none sets a bit of the modes above. The levels the BACnet value objects name
-    ''' together are the allocation flags alone, so these objects are added up to their template's count.
+    ''' 2 ^ 11, so none sets a bit of the modes above.
     ''' </summary>
     Advanced                        = 1 * 2 ^ 11 Or InactiveAllowed
     AlarmingClient                  = 2 * 2 ^ 11
@@ -185,11 +184,13 @@ Public Enum ResourceMode
     IPNetwork                       = 23 * 2 ^ 11
     Include                         = 24 * 2 ^ 11
     IsWriteableViaInputPortSet      = 25 * 2 ^ 11
-    LevelFive                       = MultipleIndexes Or MultipleResources Or SharingAllowed Or InactiveAllowed
-    LevelFour                       = MultipleIndexes Or MultipleResources Or SharingAllowed Or InactiveAllowed
-    LevelOne                        = MultipleIndexes Or MultipleResources Or SharingAllowed Or InactiveAllowed
-    LevelThree                      = MultipleIndexes Or MultipleResources Or SharingAllowed Or InactiveAllowed
-    LevelTwo                        = MultipleIndexes Or MultipleResources Or SharingAllowed Or InactiveAllowed
+    ' The levels are the bits of a value object's mode (the IP value resources name all five): as 032's BACnet values,
+    ' several indexes and resources, shared, inactive allowed, dynamic.
+    LevelFive                       = Dynamic
+    LevelFour                       = InactiveAllowed
+    LevelOne                        = MultipleIndexes
+    LevelThree                      = SharingAllowed
+    LevelTwo                        = MultipleResources
     Master                          = 31 * 2 ^ 11
     NoHardware                      = 32 * 2 ^ 11
     Normal                          = 33 * 2 ^ 11
