@@ -142,7 +142,21 @@ Public Class IPUIPlatform
         RegisterInternalVariablesViewer()
     End Sub
 
+    ''' <summary>
+    ''' The Resources Viewer's internal variables, whose "Configure..." opens the resource tree on the one chosen.
+    ''' </summary>
     Protected Overridable Sub RegisterInternalVariablesViewer()
+        Dim internalVariablesViewer As New BacnetIPDynamicResourceViewer()
+        internalVariablesViewer.SetViewerName("Internal Variables")
+        internalVariablesViewer.SupportedResourceTypes.Add(ResolveSurrogateType(Of InternalVariableResource)())
+        internalVariablesViewer.AddContextMenuItem("SetValue", "Set Value...", 1, True, True, AddressOf OnInternalVariableSetValueOnViewer, AddressOf OnQueryInternalVariableSetValueOnViewer)
+        internalVariablesViewer.ColumnsCreationMode = ResourceViewers.DynamicResourceViewGridColumnsCreationMode.Custom
+        internalVariablesViewer.RefreshHandler = New DynamicResourceViewGridInternalVariableRefreshHandler()
+        ' This resource, with index -1, only supplies the Persist property for the column definition.
+        internalVariablesViewer.AddResourceViewGridColumnForProperties(New Braretix.Shared.Properties.ObjectProperty() {New InternalVariableResource(-1).Persist})
+        internalVariablesViewer.AddNetworkAccessColumn("Value", "Value")
+        internalVariablesViewer.ResourceGridColumns.Add(New ResourceViewers.FormatGridColumn("Format", internalVariablesViewer))
+        RegisterResourceViewer(internalVariablesViewer)
     End Sub
 
     Protected Overridable Sub RegisterInternalVariableLinkToMenuTool()

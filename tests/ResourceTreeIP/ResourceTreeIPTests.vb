@@ -108,7 +108,9 @@ Public Class ResourceTreeIPTests
                                                                                                                                            End Sub)
                 guard.Start()
                 poll.Start()
-                app.UIPlatform.ShowResourceConfiguration()
+                ' The user opens the tree with Configure... on the Resources Viewer's internal variables.
+                Dim viewer = app.ResourcesViewer.ResourceViewers.OfType(Of UIPlatforms.ResourceViewers.ResourceViewGrid)().Single(Function(v) v.ViewerName = "Internal Variables")
+                GetType(UIPlatforms.ResourceViewers.ResourceViewGrid).GetMethod("OnContextMenuToolClicked", Flags).Invoke(viewer, {viewer.GetContextMenuItem("Configure")})
                 poll.Dispose()
                 guard.Dispose()
                 Assert.Empty(dialogs)

@@ -165,7 +165,7 @@ Namespace IP2
 
 			internalVariablesViewer.ResourceGridColumns.Add( New FormatGridColumn( "Format",
 																			internalVariablesViewer ) )
-			Application.ResourcesViewer.RegisterResourceViewer( internalVariablesViewer )
+			RegisterResourceViewer( internalVariablesViewer )
 		End Sub
 
 		Protected Overrides Function FirmwareUpgradePath() As String
