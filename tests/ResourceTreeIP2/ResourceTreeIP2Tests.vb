@@ -1,0 +1,164 @@
+Imports System.Net
+Imports System.Net.Sockets
+Imports System.Reflection
+Imports System.Windows.Forms
+Imports Braretix.Gpl.Model
+Imports Braretix.Gpl.Model.Configuration.IP2
+Imports Braretix.Gpl.Model.Configuration.IP2.ByteLight
+Imports Braretix.Gpl.Model.Configuration.IP2.EnOcean
+Imports Braretix.Gpl.Model.Configuration.IP2.MBus
+Imports Braretix.Gpl.Model.Configuration.IP2.SmartSense
+Imports Braretix.Gpl.Model.Platforms
+Imports Braretix.Gpl.Model.Platforms.IP2
+Imports Braretix.Gpl.UI
+Imports Braretix.Gpl.UI.Startup
+Imports Braretix.Gpl.UI.UIPlatforms
+Imports Braretix.Gpl.UI.UIPlatforms.Common.Configuration.ObjectTree
+Imports Braretix.Gpl.UI.UIPlatforms.IP2
+Imports Braretix.Network.Data
+Imports Braretix.Network.Win.ObjectTree
+Imports Braretix.Plugin
+
+''' <summary>
+''' GFX's IP2 resource tree, connected over REST to the IP2 controller stand-in (stubs/IP2Rest), edited as a user edits it:
+''' value objects and one resource of each IP2 plug-in family added and edited, OK accepted, the project saved and opened again.
+''' </summary>
+Public Class ResourceTreeIP2Tests
+
+    <Fact>
+    Public Sub ResourcesAddedAndEditedInTheTreeAreInTheReopenedProject()
+        Const Flags As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Instance Or BindingFlags.Static
+        Dim registries = {GetType(Platform), GetType(UIPlatform)}.Select(Function(t) CType(t.GetField("_RegisteredExtensionTypes", Flags).GetValue(Nothing), List(Of Tuple(Of Type, Type)))).ToList()
+        Dim registered = registries.Select(Function(r) r.ToList()).ToList()
+        Dim listener As New TcpListener(IPAddress.Loopback, 0)
+        listener.Start()
+        Dim port As Integer = CType(listener.LocalEndpoint, IPEndPoint).Port
+        listener.Stop()
+        Dim standIn = Process.Start(New ProcessStartInfo("mono", """" & Path.GetFullPath(Path.Combine(ProgramRun.Beside(""), "..", "..", "..", "stubs", "IP2Rest", "bin", "Debug", "IP2Rest.exe")) & """ --port " & port) With {.UseShellExecute = False, .RedirectStandardOutput = True})
+        standIn.StandardOutput.ReadLine()
+        Dim runtime = GplApplicationRuntimeManager.Instance
+        Dim server As IObjectServer = Nothing
+        Dim starterTypes = CType(GetType(PluginStartupManager).GetField("m_StarterTypes", Flags).GetValue(Nothing), List(Of Type))
+        Dim startersBefore = starterTypes.ToList()
+        Dim connected = GetType(ApplicationRuntimeManager).GetField("ObjectServerConnectedEvent", Flags)
+        Dim windows = connected.GetValue(runtime)
+        Dim file = Path.Combine(Path.GetTempPath(), "tree-ip2-" & Guid.NewGuid().ToString("N") & ".gfx")
+        Try
+            registries(0).RemoveAll(Function(e) e.Item1 Is GetType(IP2Platform))
+            registries(1).RemoveAll(Function(e) e.Item1 Is GetType(IP2UIPlatform))
+            Braretix.Gpl.Model.CustomEnumerations.GeneralEnumerationManager.GeneralEnumerationBaseDirectory = Path.Combine(ProgramRun.Beside(""), "Config")
+            GetType(Braretix.Gpl.Model.CustomEnumerations.GeneralEnumerationManager).GetField("_Instance", Flags).SetValue(Nothing, Nothing)
+            starterTypes.Clear()
+            connected.SetValue(runtime, Nothing)
+            GetType(GplApplicationRuntimeManager).GetMethod("OnStartingApplication", Flags).Invoke(runtime, Nothing)
+            Using handler As New RestConnectionHandler(), main As New Forms.Main()
+                main.Show()
+                Application.DoEvents()
+                Dim app = CType(GetType(Forms.Main).GetField("m_MainUI", Flags).GetValue(main), GplApplication)
+                app.ApplicationExtensionManager.RegisterExtensionsFromFolder(ProgramRun.Beside(""), "*.IP2.dll")
+                IP2DeviceTemplateManager.Instance.ReloadTemplates()
+                CType(handler, IDirectConnectionHandler).Initialize()
+                For Each entry In {({"txtAddress", "127.0.0.1"}), ({"txtPort", port.ToString()}), ({"txtUsername", "admin"}), ({"txtPassword", "admin"})}
+                    handler.Controls.Find(entry(0), True).Single().Text = entry(1)
+                Next
+                server = handler.Connect(runtime)
+                Assert.IsType(Of IP2UIPlatform)(app.UIPlatform)
+
+                ' The resource tree as the platform's ShowObjectTree builds it, short of showing its (modal) window, whose group summaries
+                ' read the objects' values from the controller.
+                Using tree = CType(GetType(UIPlatforms.IP.IPUIPlatform).GetMethod("CreateResourceConfigurationManager", Flags).Invoke(app.UIPlatform, Nothing), UIPlatforms.IP.IPResourceConfigurationManager)
+                    For Each extension In app.UIPlatform.GetPlatformExtensions().OfType(Of UIPlatforms.IP.IPUIPlatformExtension)()
+                        extension.CustomizeResourceTree(tree, app.ProjectManager)
+                    Next
+                    Dim all = Function() AllObjects(tree.DisplayableObjects).ToList()
+                    ' A group may name the IP type its IP2 type stands for.
+                    Dim group = Function(t As Type) all().OfType(Of DisplayableResourceGroup)().First(Function(g) g.ResourceType Is t OrElse g.ResourceType Is t.BaseType)
+                    Dim add = Sub(g As IDisplayableObject) g.Actions.GetActionByKey("Add").InvokeAction(g)
+                    Dim values = group(GetType(IP2BacnetAnalogValueResource))
+                    add(values)
+                    add(values)
+                    Dim kept = all().OfType(Of DisplayableResource)().Where(Function(d) TypeOf d.Resource Is IP2BacnetAnalogValueResource).ToList()
+                    Assert.Equal(2, kept.Count)
+                    kept(0).Rename("Supply Temperature")
+                    Dim av = CType(kept(0).Resource, IP2BacnetAnalogValueResource)
+                    av.Description = "Supply air"
+                    av.DefaultValue.Value = 21
+                    kept(1).Actions.GetActionByKey("Delete").InvokeAction(kept(1))
+
+                    add(group(GetType(IP2EnOceanDeviceResource)))
+                    Dim enOcean = CType(all().OfType(Of DisplayableResource)().Last(Function(d) TypeOf d.Resource Is IP2EnOceanDeviceResource).Resource, IP2EnOceanDeviceResource)
+                    enOcean.DeviceType.Value = Braretix.Gpl.Model.Configuration.Common.EnOceanDeviceProfileManager.DeviceInfo.Groups.Single().Devices.Single(Function(d) d.Name = "Rocker Switch").EquipmentProfileValue
+                    enOcean.RepeatTime.Value = 2
+                    add(group(GetType(IP2MBusDeviceResource)))
+                    add(group(GetType(IP2ByteLightGroupResource)))
+                    add(group(GetType(IP2SmartSenseModuleResource)))
+                    Dim errors As New List(Of String)
+                    For Each obj In all().OfType(Of ISupportsValidation)()
+                        Try
+                            obj.Validate()
+                        Catch ex As Exception
+                            errors.Add(CType(obj, IDisplayableObject).DisplayName & ": " & ex.Message)
+                        End Try
+                    Next
+                    Assert.Empty(errors)
+                    tree.SaveChanges(True) ' OK
+                End Using
+                ' The platform sends what changed to the controller: every task ends, and without error but the BLE room device's
+                ' object, whose binding write requests are not built yet.
+                Dim taskManager = app.ProjectManager.Project.TaskManager
+                Dim failed As New List(Of String)
+                Dim onStateChanged As TaskManager.TaskStateChangedEventHandler = Sub(sender, e)
+                                                                                    If e.Task.TaskState = TaskState.ErrorOccured Then failed.Add(e.Task.Name)
+                                                                                End Sub
+                AddHandler taskManager.TaskStateChanged, onStateChanged
+                Dim until = Date.Now.AddSeconds(60)
+                Do While (taskManager.Tasks.Count > 0 OrElse taskManager.IsProcessingTasks) AndAlso Date.Now < until
+                    Application.DoEvents()
+                    Threading.Thread.Sleep(100)
+                Loop
+                RemoveHandler taskManager.TaskStateChanged, onStateChanged
+                Assert.Empty(failed.Where(Function(t) Not t.StartsWith("Configure BLE Room Device Object")))
+
+                app.ProjectManager.Project.SaveToFile(file, False) ' as File > Export saves it
+                ' Read back as File > Import reads it.
+                Dim reopened As Project
+                Using stream As New FileStream(file, FileMode.Open, FileAccess.Read)
+                    reopened = Project.FromStreamAndResolve(stream, app.DevicePlatform)
+                End Using
+                reopened.SetDevicePlatform(app.DevicePlatform)
+                Dim resources = reopened.ResourceManager
+                Dim value = resources.GetResources(GetType(IP2BacnetAnalogValueResource), True).Cast(Of IP2BacnetAnalogValueResource)().Single()
+                Assert.Equal("Supply Temperature", value.Name)
+                Assert.Equal("Supply air", value.Description)
+                Assert.Equal(21.0F, value.DefaultValue.Value)
+                Assert.Equal(2, resources.GetResources(GetType(IP2EnOceanDeviceResource), True).Cast(Of IP2EnOceanDeviceResource)().Single().RepeatTime.Value)
+                For Each resourceType In {GetType(IP2MBusDeviceResource), GetType(IP2ByteLightGroupResource), GetType(IP2SmartSenseModuleResource)}
+                    Assert.True(resources.GetResources(resourceType, True).Count = 1, resourceType.Name & " is not in the reopened project")
+                Next
+                app.ConnectToDevice(Nothing, False, False, False)
+            End Using
+        Finally
+            For i = 0 To registries.Count - 1
+                registries(i).Clear()
+                registries(i).AddRange(registered(i))
+            Next
+            starterTypes.Clear()
+            starterTypes.AddRange(startersBefore)
+            connected.SetValue(runtime, windows)
+            GetType(ApplicationRuntimeManager).GetField("m_PluginStarter", Flags).SetValue(runtime, Nothing)
+            server?.CloseConnection()
+            standIn.Kill()
+            IO.File.Delete(file)
+        End Try
+    End Sub
+
+    Private Shared Iterator Function AllObjects(objects As IEnumerable(Of IDisplayableObject)) As IEnumerable(Of IDisplayableObject)
+        For Each obj In objects
+            Yield obj
+            For Each child In AllObjects(obj.DisplayableObjects)
+                Yield child
+            Next
+        Next
+    End Function
+
+End Class
