@@ -137,6 +137,10 @@ Namespace Xml
       If String.IsNullOrEmpty(xml) Then Return
       Dim fragment As XmlDocumentFragment = toNode.OwnerDocument.CreateDocumentFragment()
       fragment.InnerXml = xml
+      ' A block written whole starts with its XML declaration, which an element cannot hold.
+      For Each declaration As XmlDeclaration In fragment.ChildNodes.OfType(Of XmlDeclaration)().ToList()
+        fragment.RemoveChild(declaration)
+      Next
       toNode.AppendChild(fragment)
     End Sub
 #End Region
