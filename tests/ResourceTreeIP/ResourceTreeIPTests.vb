@@ -19,6 +19,10 @@ Public Class ResourceTreeIPTests
     <Fact>
     Public Sub ResourcesAddedAndEditedInTheTreeAreInTheReopenedProject()
         Const Flags As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Instance Or BindingFlags.Static
+        ' The EnOcean profiles are read once, from the Config folder beside the program: another test may have read them elsewhere.
+        If Braretix.Gpl.Model.Configuration.Common.EnOceanDeviceProfileManager.DeviceInfo.Groups.Count = 0 Then
+            GetType(Braretix.Gpl.Model.Configuration.Common.EnOceanDeviceProfileManager).GetMethod("ReadDeviceProfiles", Flags).Invoke(Nothing, {Path.Combine(ProgramRun.Beside(""), "Config", "WirelessSensors.xml")})
+        End If
         Braretix.Gpl.Model.CustomEnumerations.GeneralEnumerationManager.GeneralEnumerationBaseDirectory = Path.Combine(ProgramRun.Beside(""), "Config")
         GetType(Braretix.Gpl.Model.CustomEnumerations.GeneralEnumerationManager).GetField("_Instance", Flags).SetValue(Nothing, Nothing)
         GetType(GplApplicationRuntimeManager).GetMethod("RegisterModelParts", Flags).Invoke(GplApplicationRuntimeManager.Instance, Nothing)

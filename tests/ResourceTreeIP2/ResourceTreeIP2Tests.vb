@@ -28,6 +28,10 @@ Public Class ResourceTreeIP2Tests
     <Fact>
     Public Sub ResourcesAddedAndEditedInTheTreeAreInTheReopenedProject()
         Const Flags As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Instance Or BindingFlags.Static
+        ' The EnOcean profiles are read once, from the Config folder beside the program: another test may have read them elsewhere.
+        If Braretix.Gpl.Model.Configuration.Common.EnOceanDeviceProfileManager.DeviceInfo.Groups.Count = 0 Then
+            GetType(Braretix.Gpl.Model.Configuration.Common.EnOceanDeviceProfileManager).GetMethod("ReadDeviceProfiles", Flags).Invoke(Nothing, {Path.Combine(ProgramRun.Beside(""), "Config", "WirelessSensors.xml")})
+        End If
         Dim registries = {GetType(Platform), GetType(UIPlatform)}.Select(Function(t) CType(t.GetField("_RegisteredExtensionTypes", Flags).GetValue(Nothing), List(Of Tuple(Of Type, Type)))).ToList()
         Dim registered = registries.Select(Function(r) r.ToList()).ToList()
         Dim listener As New TcpListener(IPAddress.Loopback, 0)

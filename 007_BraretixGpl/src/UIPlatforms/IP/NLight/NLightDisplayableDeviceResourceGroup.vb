@@ -126,7 +126,7 @@ Public Class NLightDisplayableDeviceResourceGroup
         Dim treeDisplayer As CommonObjectTreeDisplayer = DirectCast(DirectCast(Me.TreeManager, IPResourceConfigurationManager).Application.UIPlatform, IPUIPlatform).ResourcesTreeDisplayer
         ' Resource events can arrive off the UI thread. The handler re-posts itself to the tree
         ' displayer's thread and returns, so tree nodes are only changed on that thread.
-        If treeDisplayer.InvokeRequired Then
+        If treeDisplayer IsNot Nothing AndAlso treeDisplayer.InvokeRequired Then
             treeDisplayer.BeginInvoke(New Action(Of Object, Object)(AddressOf OnResourceAdded), sender, e)
         Else
             ' The Contains check skips devices already registered, for example those loaded by the
@@ -150,7 +150,8 @@ Public Class NLightDisplayableDeviceResourceGroup
     Private Sub OnResourceRemoved(ByVal sender As Object, ByVal e As ResourceEventArgs)
 
         Dim treeDisplayer As CommonObjectTreeDisplayer = DirectCast(DirectCast(Me.TreeManager, IPResourceConfigurationManager).Application.UIPlatform, IPUIPlatform).ResourcesTreeDisplayer
-        If treeDisplayer.InvokeRequired Then
+        ' The tree's extensions are set up (a removal may come then) before its window is shown.
+        If treeDisplayer IsNot Nothing AndAlso treeDisplayer.InvokeRequired Then
             treeDisplayer.BeginInvoke(New Action(Of Object, Object)(AddressOf OnResourceRemoved), sender, e)
         Else
             ' Only removals with a Context of 0 change anything; any other removal leaves the node
