@@ -31,6 +31,10 @@ Public Class SmartSenseOnEmulatorTests
         Dim windows = connected.GetValue(runtime)
         Dim registries = {GetType(Braretix.Gpl.Model.Platforms.Platform), GetType(UIPlatforms.UIPlatform)}.Select(Function(t) CType(t.GetField("_RegisteredExtensionTypes", Flags).GetValue(Nothing), List(Of Tuple(Of Type, Type)))).ToList()
         Dim registered = registries.Select(Function(r) r.ToList()).ToList()
+        Dim extensions = Path.GetFullPath(Path.Combine(ProgramRun.Beside(""), "..", "..", "..", "038_BraretixGplUI", "src", "bin", "Debug", "Extensions"))
+        Dim plugIns = Directory.GetFiles(extensions, "*.dll").Select(Function(f) Path.GetFileNameWithoutExtension(f)).ToList()
+        ' Other tests register some of these plug-ins themselves: here only the extension manager's loading registers them.
+        registries.ForEach(Sub(r) r.RemoveAll(Function(e) plugIns.Contains(e.Item2.Assembly.GetName().Name)))
         Dim url = "http://127.0.0.1:" & port & "/api/rest"
         Try
             Using client As New WebClient()
@@ -53,7 +57,7 @@ Public Class SmartSenseOnEmulatorTests
                 Braretix.Gpl.Model.CustomEnumerations.GeneralEnumerationManager.GeneralEnumerationBaseDirectory = Path.Combine(ProgramRun.Beside(""), "Config")
                 GetType(Braretix.Gpl.Model.CustomEnumerations.GeneralEnumerationManager).GetField("_Instance", Flags).SetValue(Nothing, Nothing)
                 Dim app = CType(GetType(Forms.Main).GetField("m_MainUI", Flags).GetValue(main), GplApplication)
-                app.ApplicationExtensionManager.RegisterExtensionsFromFolder(Path.GetFullPath(Path.Combine(ProgramRun.Beside(""), "..", "..", "..", "038_BraretixGplUI", "src", "bin", "Debug", "Extensions")), "*.dll")
+                app.ApplicationExtensionManager.RegisterExtensionsFromFolder(extensions, "*.dll")
                 Braretix.Gpl.Model.Platforms.IP.IPDeviceTemplateManager.Instance.ReloadTemplates()
                 For Each entry In {({"txtAddress", "127.0.0.1"}), ({"txtPort", port.ToString()}), ({"txtUsername", "admin"}), ({"txtPassword", "admin"})}
                     handler.Controls.Find(entry(0), True).Single().Text = entry(1)
