@@ -107,8 +107,7 @@ Public Class ResourceTreeIP2Tests
                     Assert.Empty(errors)
                     tree.SaveChanges(True) ' OK
                 End Using
-                ' The platform sends what changed to the controller: every task ends, and without error but the BLE room device's
-                ' object, whose binding write requests are not built yet.
+                ' The platform sends what changed to the controller: every task ends without error.
                 Dim taskManager = app.ProjectManager.Project.TaskManager
                 Dim failed As New List(Of String)
                 Dim onStateChanged As TaskManager.TaskStateChangedEventHandler = Sub(sender, e)
@@ -121,7 +120,7 @@ Public Class ResourceTreeIP2Tests
                     Threading.Thread.Sleep(100)
                 Loop
                 RemoveHandler taskManager.TaskStateChanged, onStateChanged
-                Assert.Empty(failed.Where(Function(t) Not t.StartsWith("Configure BLE Room Device Object")))
+                Assert.Empty(failed)
 
                 app.ProjectManager.Project.SaveToFile(file, False) ' as File > Export saves it
                 ' Read back as File > Import reads it.
