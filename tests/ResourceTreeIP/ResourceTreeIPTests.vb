@@ -78,6 +78,19 @@ Public Class ResourceTreeIPTests
                             kept(1).Actions.GetActionByKey("Delete").InvokeAction(kept(1))
                             Application.DoEvents()
 
+                            ' Two EnOcean devices of no type are refused at OK; the first deleted, OK shows the other.
+                            Dim ok = CType(tree.Controls.Find("btnOK", True).Single(), Button)
+                            add(group(GetType(EnOcean.EnOceanDeviceResource)))
+                            Dim untyped = resourceOf(GetType(EnOcean.EnOceanDeviceResource))
+                            add(group(GetType(EnOcean.EnOceanDeviceResource)))
+                            Dim other = resourceOf(GetType(EnOcean.EnOceanDeviceResource))
+                            ok.PerformClick()
+                            untyped.Actions.GetActionByKey("Delete").InvokeAction(untyped)
+                            Application.DoEvents()
+                            ok.PerformClick()
+                            Assert.Equal(New IDisplayableObject() {other}, tree.SelectedObjects.ToArray())
+                            other.Actions.GetActionByKey("Delete").InvokeAction(other)
+                            Application.DoEvents()
                             add(group(GetType(EnOcean.EnOceanDeviceResource)))
                             Dim enOcean = CType(resourceOf(GetType(EnOcean.EnOceanDeviceResource)).Resource, EnOcean.EnOceanDeviceResource)
                             enOcean.DeviceType.Value = Braretix.Gpl.Model.Configuration.Common.EnOceanDeviceProfileManager.DeviceInfo.Groups.Single().Devices.Single(Function(d) d.Name = "Rocker Switch").EquipmentProfileValue
@@ -95,7 +108,7 @@ Public Class ResourceTreeIPTests
                                 End Try
                             Next
                             Assert.Empty(errors)
-                            CType(tree.Controls.Find("btnOK", True).Single(), Button).PerformClick()
+                            ok.PerformClick()
                             accepted = tree.DialogResult = DialogResult.OK
                         Catch ex As Exception
                             failure = ex
