@@ -134,15 +134,10 @@ Public Class ResourceTreeIPTests
                 Assert.Null(failure)
                 Assert.True(accepted, "OK was refused")
 
-                app.ProjectManager.Project.SaveToFile(file, False) ' as File > Export saves it
+                Assert.True(app.ExportProjectToFile(file, False)) ' File > Export
                 app.CloseProject(False)
-                ' Read back as File > Import reads it.
-                Dim reopened As Project
-                Using stream As New FileStream(file, FileMode.Open, FileAccess.Read)
-                    reopened = Project.FromStreamAndResolve(stream, app.DevicePlatform)
-                End Using
-                reopened.SetDevicePlatform(app.DevicePlatform)
-                Dim resources = reopened.ResourceManager
+                Assert.True(app.ImportProjectFromFile(file, False)) ' File > Import
+                Dim resources = app.ProjectManager.Project.ResourceManager
                 Dim values2 = resources.GetResources(GetType(BacnetIPAnalogValueResource), True).Cast(Of BacnetIPAnalogValueResource)().ToList()
                 Assert.Equal("Supply Temperature", values2.Single().Name)
                 Assert.Equal("Supply air", values2.Single().Description)

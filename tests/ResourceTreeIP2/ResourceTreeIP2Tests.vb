@@ -122,14 +122,20 @@ Public Class ResourceTreeIP2Tests
                 RemoveHandler taskManager.TaskStateChanged, onStateChanged
                 Assert.Empty(failed)
 
-                app.ProjectManager.Project.SaveToFile(file, False) ' as File > Export saves it
-                ' Read back as File > Import reads it.
-                Dim reopened As Project
-                Using stream As New FileStream(file, FileMode.Open, FileAccess.Read)
-                    reopened = Project.FromStreamAndResolve(stream, app.DevicePlatform)
+                Assert.True(app.ExportProjectToFile(file, False)) ' File > Export
+                app.CloseProject(False)
+                ' A dialog the import opens (the controller's own data offered back) is answered No, and named.
+                Dim dialogs As New List(Of String)
+                Using guard As New System.Windows.Forms.Timer() With {.Interval = 2000}
+                    AddHandler guard.Tick, Sub() Application.OpenForms.Cast(Of Form)().Where(Function(f) f.Modal).ToList().ForEach(Sub(f)
+                                                                                                                          dialogs.Add(f.Text)
+                                                                                                                          f.Close()
+                                                                                                                      End Sub)
+                    guard.Start()
+                    Assert.True(app.ImportProjectFromFile(file, False)) ' File > Import
                 End Using
-                reopened.SetDevicePlatform(app.DevicePlatform)
-                Dim resources = reopened.ResourceManager
+                Assert.Empty(dialogs)
+                Dim resources = app.ProjectManager.Project.ResourceManager
                 Dim value = resources.GetResources(GetType(IP2BacnetAnalogValueResource), True).Cast(Of IP2BacnetAnalogValueResource)().Single()
                 Assert.Equal("Supply Temperature", value.Name)
                 Assert.Equal("Supply air", value.Description)
