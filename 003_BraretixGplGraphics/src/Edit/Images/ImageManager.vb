@@ -80,11 +80,11 @@ Namespace Edit.Images
             Return g
         End Function
 
-        ''' <summary>Paints every shape, then every link, of a manager.</summary>
-        Private Shared Sub PaintItems(ByVal manager As GlobalManager, ByVal g As System.Drawing.Graphics, ByVal paintZoom As Boolean)
+        ''' <summary>Paints every shape (only those reaching into area when one is given), then every link, of a manager.</summary>
+        Private Shared Sub PaintItems(ByVal manager As GlobalManager, ByVal g As System.Drawing.Graphics, ByVal paintZoom As Boolean, Optional ByVal area As Rectangle = Nothing)
             g.SmoothingMode = SmoothingMode.AntiAlias
             For Each item As Shape In manager.Shapes
-                item.Paint(g, item.Selected, manager.PaintShadow, paintZoom)
+                If area.IsEmpty OrElse item.GetBounds().IntersectsWith(area) Then item.Paint(g, item.Selected, manager.PaintShadow, paintZoom)
             Next
             For Each item As Link In manager.Links
                 item.Paint(g, manager.Shapes, item.Selected, False, manager.PaintShadow)
@@ -103,7 +103,17 @@ Namespace Edit.Images
                 g.TranslateTransform(-scroll.X, -scroll.Y)
                 g.ScaleTransform(manager.Percent, manager.Percent)
                 g.TranslateTransform(manager.PointManager(Locations.Page).X, manager.PointManager(Locations.Page).Y)
-                PaintItems(manager, g, False)
+                ' libgdiplus joins a block's body to the clip on a bitmap over both, so the window is painted in tiles
+                ' of 1000 logic units, each with the blocks that reach into it (as Print does).
+                Dim clip = g.Clip, area = Rectangle.Inflate(Rectangle.Round(g.ClipBounds), 1, 1)
+                For tileX = area.Left To area.Right - 1 Step 1000
+                    For tileY = area.Top To area.Bottom - 1 Step 1000
+                        Dim tile = Rectangle.Intersect(area, New Rectangle(tileX, tileY, 1000, 1000))
+                        g.Clip = clip
+                        g.IntersectClip(tile)
+                        PaintItems(manager, g, False, tile)
+                    Next
+                Next
             End Using
         End Sub
 
