@@ -2,9 +2,11 @@
 ' frames the client writes (24-byte header: sequence number, total length, request flag; then the payload:
 ' service class, service, members encoded by 028's BcpEncoder) for the Database services the client opens a
 ' session with: session settings, challenge and digest authentication (an enabled user's), server and user info, network tree,
-' node info (a LON station's tree: its devices with their LON attributes), device state, database object value (a node's Slot elements), device property read, station file list, read, write and delete; and the BACnet field bus services ReadProperty, WriteProperty,
+' node info (a LON station's tree: its devices with their LON attributes), device state, slot rename (a LON device's network variables), database object value (a node's Slot elements), device property read, station file list, read, write and delete; and the BACnet field bus services ReadProperty, WriteProperty,
 ' ReadPropertyMultiple, AtomicReadFile and AtomicWriteFile (stream access) on the station's devices, whose program
-' objects carry out the program changes written to them, and ConfirmedPrivateTransfer from the device's private services.
+' objects carry out the program changes written to them, and ConfirmedPrivateTransfer from the device's private services;
+' the LON field bus services GetDeviceState (the device's state), GetDeviceTemplate (its DeviceTemplate element) and ReadFtp
+' (its DeviceFile elements by file index).
 ' A field bus request before login, or a write from a user who may not write, gets the device's BACnet error. Other
 ' field bus services are answered ServiceNotImplemented.
 Imports System.Net
@@ -19,6 +21,7 @@ Imports Braretix.Network.Data.Bacnet
 Imports Braretix.Network.Data.Bacnet.BcpProtocol.FieldBus
 Imports Braretix.Network.Data.BcpProtocol.v3.FieldBus
 Imports Braretix.Shared.Tools
+Imports Lon = Braretix.Network.Data.Lon.AX.Protocol.v3
 
 Public Class BcpStandInServer
 
@@ -30,6 +33,9 @@ Public Class BcpStandInServer
     Private Const AtomicReadFileService As Integer = 6
     Private Const AtomicWriteFileService As Integer = 7
     Private Const ConfirmedPrivateTransferService As Integer = 18
+    Private Const LonGetDeviceStateService As Integer = 2
+    Private Const LonGetDeviceTemplateService As Integer = 20
+    Private Const LonReadFtpService As Integer = 6
 
     Private ReadOnly m_Station As BcpStation
     Private ReadOnly m_Listener As TcpListener
@@ -131,6 +137,16 @@ Public Class BcpStandInServer
             If fieldBusService = ConfirmedPrivateTransferService Then Return AnswerConfirmedPrivateTransfer(Decode(Of ConfirmedPrivateTransferRequest)(fieldBusMembers))
         End If
 
+        ' A LON field bus request: the device's state and template, from the station file.
+        If serviceClass = BcpServiceClass.FieldBus AndAlso service = 1 Then
+            Dim lonService As Integer = BinaryConverter.ToInt32(payload, 12, Endianness.BigEndian)
+            Dim lonMembers(payload.Length - 17) As Byte
+            Array.Copy(payload, 16, lonMembers, 0, lonMembers.Length)
+            If lonService = LonGetDeviceStateService Then Return AnswerLonDeviceState(Decode(Of Lon.GetDeviceStateRequest)(lonMembers))
+            If lonService = LonReadFtpService Then Return AnswerLonReadFtp(Decode(Of Lon.ReadFtpRequest)(lonMembers))
+            If lonService = LonGetDeviceTemplateService Then Return AnswerLonDeviceTemplate(Decode(Of Lon.GetDeviceTemplateRequest)(lonMembers))
+        End If
+
         Dim response As Object
         If serviceClass <> BcpServiceClass.Database Then
             response = New DatabaseErrorResponse With {.ResponseCode = DatabaseResponseCode.ServiceNotImplemented}
@@ -143,6 +159,48 @@ Public Class BcpStandInServer
         BinaryConverter.PutBytes(CInt(BcpServiceClass.Database), result, 0, Endianness.BigEndian)
         BinaryConverter.PutBytes(service, result, 4, Endianness.BigEndian)
         Array.Copy(encoded, 0, result, 8, encoded.Length)
+        Return result
+    End Function
+
+    ''' <summary>A LON device's state: its station file state (s), as the device reports it.</summary>
+    Private Function AnswerLonDeviceState(request As Lon.GetDeviceStateRequest) As Byte()
+        Dim device As XElement = m_Station.FindNode(request.DeviceHandle)
+        If device Is Nothing OrElse device.Name <> "Dev" Then Return LonAnswer(PduType.Error, LonGetDeviceStateService, New Lon.FieldBusErrorResponse With {.ResponseCode = Lon.FieldBusResponseCode.Failed})
+        Return LonAnswer(PduType.Response, LonGetDeviceStateService, New Lon.GetDeviceStateSuccessResponse With {
+            .NetworkInterfaceName = request.NetworkInterfaceName, .DeviceHandle = request.DeviceHandle, .DeviceSubnetId = request.DeviceSubnetId,
+            .DeviceNodeId = request.DeviceNodeId, .NodeState = CType(CInt(device.Attribute("s")), Braretix.Network.Data.Lon.DeviceState)})
+    End Function
+
+    ''' <summary>A LON device's template (its LonMark objects and network variables): the DeviceTemplate element of its station file entry.</summary>
+    Private Function AnswerLonDeviceTemplate(request As Lon.GetDeviceTemplateRequest) As Byte()
+        Dim template As XElement = m_Station.FindNode(request.DeviceHandle)?.Element("DeviceTemplate")
+        If template Is Nothing Then Return LonAnswer(PduType.Error, LonGetDeviceTemplateService, New Lon.FieldBusErrorResponse With {.ResponseCode = Lon.FieldBusResponseCode.Failed})
+        Return LonAnswer(PduType.Response, LonGetDeviceTemplateService, New Lon.GetDeviceTemplateSuccessResponse With {
+            .NetworkInterfaceName = request.NetworkInterfaceName, .DeviceHandle = request.DeviceHandle, .DeviceSubnetId = request.DeviceSubnetId,
+            .DeviceNodeId = request.DeviceNodeId, .XmlTemplate = template.ToString()})
+    End Function
+
+    ''' <summary>A LON device's file (FTP): up to BufferLength bytes from StartPosition of its DeviceFile element of that index (none: empty).</summary>
+    Private Function AnswerLonReadFtp(request As Lon.ReadFtpRequest) As Byte()
+        Dim device As XElement = m_Station.FindNode(request.DeviceHandle)
+        If device Is Nothing OrElse device.Name <> "Dev" Then Return LonAnswer(PduType.Error, LonReadFtpService, New Lon.FieldBusErrorResponse With {.ResponseCode = Lon.FieldBusResponseCode.Failed})
+        Dim file As XElement = device.Elements("DeviceFile").FirstOrDefault(Function(x) CInt(x.Attribute("instance")) = request.FileIndex)
+        Dim data As Byte() = If(file Is Nothing, New Byte() {}, FromHex(CStr(file.Attribute("value"))))
+        Return LonAnswer(PduType.Response, LonReadFtpService, New Lon.ReadFtpSuccessResponse With {
+            .NetworkInterfaceName = request.NetworkInterfaceName, .DeviceHandle = request.DeviceHandle, .DeviceSubnetId = request.DeviceSubnetId,
+            .DeviceNodeId = request.DeviceNodeId, .Data = data.Skip(request.StartPosition).Take(request.BufferLength).ToArray()})
+    End Function
+
+    ''' <summary>Payload of a LON field bus response: service class, 1, PDU type, service, response code, then the encoded object.</summary>
+    Private Shared Function LonAnswer(pdu As PduType, service As Integer, response As Object) As Byte()
+        Dim encoded As Byte() = New ResponseEncoder().EncodeObject(response)
+        Dim result(encoded.Length + 19) As Byte
+        BinaryConverter.PutBytes(CInt(BcpServiceClass.FieldBus), result, 0, Endianness.BigEndian)
+        BinaryConverter.PutBytes(1, result, 4, Endianness.BigEndian)
+        BinaryConverter.PutBytes(CInt(pdu), result, 8, Endianness.BigEndian)
+        BinaryConverter.PutBytes(service, result, 12, Endianness.BigEndian)
+        BinaryConverter.PutBytes(CInt(If(pdu = PduType.Response, Lon.FieldBusResponseCode.OK, Lon.FieldBusResponseCode.Failed)), result, 16, Endianness.BigEndian)
+        Array.Copy(encoded, 0, result, 20, encoded.Length)
         Return result
     End Function
 
@@ -544,6 +602,24 @@ Public Class BcpStandInServer
                 If device Is Nothing OrElse device.Name <> "Dev" Then Return Failure(DatabaseResponseCode.InvalidDeviceHandle)
                 Return New GetDeviceStateSuccessResponse With {.State = If(CStr(device.Attribute("online")) = "false", DatabaseDeviceState.Offline, DatabaseDeviceState.Online)}
 
+            Case DatabaseServiceType.RenameSlot
+                ' Each handle is a BQL query and a device handle ("bql:select ... where nvProps.nvIndex='4'|h:22", or
+                ' "... where name='Program'|h:22"): the network variable of that index, or the entry of that name, of the
+                ' device's template takes the display name as its station (AX) name.
+                Dim request As RenameSlotRequest = Decode(Of RenameSlotRequest)(members)
+                If Not Users(session).CanWrite Then Return Failure(DatabaseResponseCode.InvalidRequestArgument)
+                For i As Integer = 0 To request.Handles.Count - 1
+                    Dim parts As String() = request.Handles(i).Split("|"c)
+                    Dim template As XElement = m_Station.FindNode(parts.Last())?.Element("DeviceTemplate")
+                    Dim match As Text.RegularExpressions.Match = Text.RegularExpressions.Regex.Match(parts(0), "(nvIndex|name)='([^']*)'")
+                    Dim slot As XElement = template?.Descendants().FirstOrDefault(Function(x) match.Success AndAlso CStr(x.Attribute(If(match.Groups(1).Value = "nvIndex", "index", "name"))) = match.Groups(2).Value)
+                    If slot Is Nothing Then Return Failure(DatabaseResponseCode.InvalidDeviceHandle)
+                    SyncLock m_Station
+                        slot.SetAttributeValue("axName", request.DisplayNames(i))
+                    End SyncLock
+                Next
+                Return New DatabaseSuccessResponse()
+
             Case DatabaseServiceType.GetObjectValue
                 ' A value of the database below a node (a device's "BcpParameters/<name>"): its Slot element, empty when it has none.
                 Dim request As GetObjectValueRequest = Decode(Of GetObjectValueRequest)(members)
@@ -624,21 +700,15 @@ Public Class BcpStandInServer
 
     ''' <summary>
     ''' Copies a Net, Fol or Dev element with only the requested attributes, down to the given depth (0: all).
-    ''' AllLonDevices lists the devices of the node directly under it, without folders, with all their LON attributes (the LON
-    ''' client asks only for the first ten properties but reads its devices' program id, neuron id, addresses and object count).
+    ''' AllLonDevices copies all the attributes (the LON client asks only for the first ten properties but reads its devices'
+    ''' program id, neuron id, addresses and object count).
     ''' </summary>
     Private Shared Function CopyNode(node As XElement, properties As HashSet(Of String), mode As DatabaseTreeBuildMode, depth As Integer) As XElement
         Dim copy As New XElement(node.Name, node.Attributes().Where(Function(x) mode = DatabaseTreeBuildMode.AllLonDevices OrElse properties.Contains(x.Name.LocalName)))
         If depth = 1 Then Return copy
-        If mode = DatabaseTreeBuildMode.AllLonDevices Then
-            For Each device As XElement In node.Descendants("Dev")
-                copy.Add(CopyNode(device, properties, mode, 1))
-            Next
-        Else
-            For Each child As XElement In node.Elements().Where(Function(x) x.Name = "Fol" OrElse x.Name = "Dev")
-                copy.Add(CopyNode(child, properties, mode, Math.Max(0, depth - 1)))
-            Next
-        End If
+        For Each child As XElement In node.Elements().Where(Function(x) x.Name = "Fol" OrElse x.Name = "Dev")
+            copy.Add(CopyNode(child, properties, mode, Math.Max(0, depth - 1)))
+        Next
         Return copy
     End Function
 

@@ -7,7 +7,8 @@
 '       <Net n="BACnet" h="h:10" ldid="1000"> <Fol n="Floor 1" h="h:11"> <Dev n="AHU1" h="h:12" s="0" did="1001" bnet="1" mac="0A" ...>
 '                                                                        (online="false": GetDeviceState says offline)
 '         <Prop object="8" instance="1001" id="77" value="75050041485531"/> (BACnet property values, ASN.1 hex; index="n" for one array element)
-'         <DeviceFile instance="1" value="4C4F47"/>                        (a File object's content, hex)
+'         <DeviceFile instance="1" value="4C4F47"/>                        (a File object's content, hex; on LON the FTP file of that index)
+'         <DeviceTemplate programId="...">                                  (a LON device's template: LMOS/LMO, NVS/NV)
 '         <DeviceFile instance="0" value="" size="24884"/>                 (size: padded with 0xFF to that length)
 '         <PrivateService number="27" value="01"/>                         (a ConfirmedPrivateTransfer's result, hex)
 '       </Dev> </Fol> </Net>

@@ -42,9 +42,12 @@ Namespace Lon.AX
             RaiseEvent Loading(Me, EventArgs.Empty)
 
             Dim axServer As AXObjectServer = DirectCast(objectServer, AXObjectServer)
-            ' No entries are added here; the communication layer loads the device contents. The
-            ' owner must be an AXDevice, or DirectCast throws InvalidCastException.
+            ' The communication layer loads the device contents. The owner must be an AXDevice, or
+            ' DirectCast throws InvalidCastException.
             axServer.CommunicationLayer.LoadDeviceContentsFromServer(DirectCast(CObj(entityCollection.Owner), AXDevice))
+            ' The device's template gave the collection the loader of its LonMark objects; the collection counts as loaded
+            ' once this returns, so that loader fills it now.
+            If entityCollection.CollectionLoader IsNot Me Then entityCollection.CollectionLoader.LoadCollection(Of T)(entityCollection)
         End Sub
     End Class
 End Namespace
