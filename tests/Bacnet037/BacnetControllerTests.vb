@@ -42,6 +42,9 @@ Public Class BacnetControllerTests
                 Block.CreateLink(analogValue.OutputPorts("Output"), multiply.InputPorts("Input2"))
                 Block.CreateLink(multiply.OutputPorts("Output"), output.InputPorts("Input"))
                 WaitForTasks(app)
+                ' The configure tasks wrote the first hardware input's configuration at the start of the controller's File 0 (blank: 0xFF).
+                Dim file0 = app.DevicePlatform.Device.GetService(Of IBacnetService)().GetObject(Of DeviceFile)(0)
+                Assert.Contains(file0.ReadFile(0, 16, True), Function(b) b <> &HFF)
 
                 Assert.True(app.CompileProject(False, False), String.Join(Environment.NewLine, app.DevicePlatform.Compiler.Output.Errors.Select(Function(e) e.ToString())))
                 Dim stats = CType(GetType(GplApplication).GetField("m_StatsListView", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(app), ListView)
