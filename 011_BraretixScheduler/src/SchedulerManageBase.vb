@@ -411,7 +411,7 @@ Public Class SchedulerManageBase
 
 		Windows.Forms.Application.DoEvents()
 		Threading.Thread.Sleep(30)
-		CType(sender, Windows.Forms.Form).Hide()
+		CType(sender, Windows.Forms.Form).Close()
 
 		If (Not found) Then
 
