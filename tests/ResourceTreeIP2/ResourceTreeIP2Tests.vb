@@ -96,6 +96,7 @@ Public Class ResourceTreeIP2Tests
                     add(group(GetType(IP2MBusDeviceResource)))
                     add(group(GetType(IP2ByteLightGroupResource)))
                     add(group(GetType(IP2SmartSenseModuleResource)))
+                    add(group(GetType(IP2BacnetScheduleResource)))
                     Dim errors As New List(Of String)
                     For Each obj In all().OfType(Of ISupportsValidation)()
                         Try
@@ -144,6 +145,27 @@ Public Class ResourceTreeIP2Tests
                 For Each resourceType In {GetType(IP2MBusDeviceResource), GetType(IP2ByteLightGroupResource), GetType(IP2SmartSenseModuleResource)}
                     Assert.True(resources.GetResources(resourceType, True).Count = 1, resourceType.Name & " is not in the reopened project")
                 Next
+                ' Build Schedule... opens the Scheduler's window enabled once loaded; a default value saved there reaches the schedule resource.
+                Dim schedule = resources.GetResources(GetType(IP2BacnetScheduleResource), True).Cast(Of IP2BacnetScheduleResource)().Single()
+                Dim before = schedule.XmlConfiguration.Value
+                Dim schedulerEnabled As Boolean = False
+                Using editor As New System.Windows.Forms.Timer() With {.Interval = 500}
+                    AddHandler editor.Tick, Sub()
+                                                Dim window = Application.OpenForms.OfType(Of Braretix.Scheduler.Main)().FirstOrDefault(Function(f) f.Visible)
+                                                If window Is Nothing OrElse Application.OpenForms.OfType(Of Braretix.Scheduler.LoadingData)().Any(Function(f) f.Visible) Then Return
+                                                editor.Stop()
+                                                schedulerEnabled = window.Enabled
+                                                Dim platform = CType(window.Controls.Find("MainControl1", True).Single(), Braretix.Scheduler.MainControl).Scheduler.PlatForm
+                                                Dim edited = CType(platform.DataManager.SelectedDataObject, Braretix.Scheduler.Model.Data.Schedule)
+                                                edited.DefaultValue = 5.0F
+                                                platform.WriteScheduleToDatabase(edited)
+                                                window.Close()
+                                            End Sub
+                    editor.Start()
+                    CType(app.UIPlatform, IP2UIPlatform).BuildScheduleOrCalendar(schedule)
+                End Using
+                Assert.True(schedulerEnabled)
+                Assert.NotEqual(before, schedule.XmlConfiguration.Value)
                 app.ConnectToDevice(Nothing, False, False, False)
             End Using
         Finally
