@@ -1,7 +1,8 @@
 ' Stand-in for an IP2 controller's REST API, which can't be had here: the controller's own identity (what its
 ' platform service reports) and its sign-in, the folder that holds the files of its GFX service, and its resources:
 ' what is written to a URI is kept and answered back, GFX's configurations (each key with the URIs it wrote) are
-' read back with what those URIs hold now, batches run their requests, and the program takes the state asked of it.
+' read back with what those URIs hold now, batches run their requests, the program takes the state asked of it, and
+' BACnet property reads are answered from the objects kept.
 Imports Newtonsoft.Json.Linq
 
 Public Class IP2StandInDevice
@@ -74,6 +75,8 @@ Public Class IP2StandInDevice
                     answer = New JArray(m_Configurations.Keys)
                 Case path.StartsWith("services/gfx/configuration/delete")
                     m_Configurations.Remove(path.Substring("services/gfx/configuration/delete".Length).Trim("/"c))
+                Case method = "POST" AndAlso path = "services/bacnet/local/objects/read-property-multiple"
+                    answer = New JObject(New JProperty("results", New JArray(body("property-references").Select(Function(r) ReadProperty(r)))))
                 Case program.Success
                     If Not m_Resources.ContainsKey("services/gfx/programs/" & program.Groups(1).Value) Then m_Resources("services/gfx/programs/" & program.Groups(1).Value) = New JObject()
                     Dim resource = m_Resources("services/gfx/programs/" & program.Groups(1).Value)
@@ -96,6 +99,63 @@ Public Class IP2StandInDevice
             End Select
         End SyncLock
         Return Net.HttpStatusCode.OK
+    End Function
+
+    ''' <summary>
+    ''' One BACnet property read ({type, instance, property}), answered ASN-encoded (base64) from the object kept under
+    ''' services/bacnet/local/objects/ with that object-identifier, as a device would: a kept property by its JSON name, the
+    ''' present value from the default value, a priority array of nulls, no reliability fault, no status flag set, in service.
+    ''' </summary>
+    Private Function ReadProperty(reference As JToken) As JObject
+        Dim result = CType(reference.DeepClone(), JObject)
+        Dim type As String = reference.Value(Of String)("type")
+        Dim kept As JToken = m_Resources.Where(Function(r) r.Key.StartsWith("services/bacnet/local/objects/") AndAlso r.Value?("object-identifier") IsNot Nothing AndAlso
+                                                   String.Equals(r.Value("object-identifier").Value(Of String)("object-type"), type, StringComparison.OrdinalIgnoreCase) AndAlso
+                                                   r.Value("object-identifier").Value(Of Integer)("object-instance") = reference.Value(Of Integer)("instance")).Select(Function(r) r.Value).FirstOrDefault()
+        Dim name As String = Text.RegularExpressions.Regex.Replace(reference.Value(Of String)("property"), "(?<=.)([A-Z])", "-$1").ToLowerInvariant()
+        Dim value As Byte() = Nothing
+        If kept IsNot Nothing Then
+            Dim stored As JToken = If(kept(name), If(name = "present-value", kept("default-value"), Nothing))
+            Select Case True
+                Case name = "present-value" AndAlso type.StartsWith("Binary")
+                    value = Tagged(9, {CByte(If(stored IsNot Nothing AndAlso stored.Type <> JTokenType.Null AndAlso CBool(stored), 1, 0))})
+                Case name = "present-value" AndAlso type.StartsWith("MultiState")
+                    value = Tagged(2, {CByte(If(stored Is Nothing OrElse stored.Type = JTokenType.Null, 1, CInt(stored)))})
+                Case name = "present-value"
+                    value = Tagged(4, BitConverter.GetBytes(If(stored Is Nothing OrElse stored.Type = JTokenType.Null, 0.0F, CSng(stored))).Reverse().ToArray())
+                Case name = "priority-array"
+                    value = New Byte(15) {} ' sixteen nulls
+                Case name = "reliability" OrElse name = "event-state" OrElse name = "units" AndAlso stored IsNot Nothing
+                    value = Tagged(9, {CByte(If(stored Is Nothing, 0, CInt(stored)))})
+                Case name = "status-flags"
+                    value = Tagged(8, {4, 0}) ' four flags, none set
+                Case name = "out-of-service"
+                    value = {&H10}
+                Case stored Is Nothing
+                Case stored.Type = JTokenType.String
+                    value = Tagged(7, {CByte(0)}.Concat(Text.Encoding.UTF8.GetBytes(CStr(stored))).ToArray())
+                Case stored.Type = JTokenType.Boolean
+                    value = {CByte(&H10 Or If(CBool(stored), 1, 0))}
+                Case stored.Type = JTokenType.Integer
+                    value = Tagged(2, BitConverter.GetBytes(CUInt(stored)).Reverse().SkipWhile(Function(b) b = 0).DefaultIfEmpty(CByte(0)).ToArray())
+                Case stored.Type = JTokenType.Float
+                    value = Tagged(4, BitConverter.GetBytes(CSng(stored)).Reverse().ToArray())
+            End Select
+        End If
+        If value Is Nothing Then
+            result("error") = 1
+            result("error-class") = If(kept Is Nothing, "Object", "Property")
+            result("error-code") = If(kept Is Nothing, "UnknownObject", "UnknownProperty")
+        Else
+            result("value") = Convert.ToBase64String(value)
+        End If
+        Return result
+    End Function
+
+    ''' <summary>A BACnet application-tagged value: tag number and length, then the data.</summary>
+    Private Shared Function Tagged(tag As Integer, data As Byte()) As Byte()
+        If data.Length < 5 Then Return {CByte(tag << 4 Or data.Length)}.Concat(data).ToArray()
+        Return {CByte(tag << 4 Or 5), CByte(data.Length)}.Concat(data).ToArray()
     End Function
 
     ''' <summary>A request's URI as the resources are kept: no /api/rest/vN/ before it, no query after it.</summary>

@@ -122,6 +122,12 @@ Public Class ResourceTreeIP2Tests
                 Loop
                 RemoveHandler taskManager.TaskStateChanged, onStateChanged
                 Assert.Empty(failed)
+                ' The group summary's BACnet reads (HandleRefresh) of the analog value the controller now holds.
+                Dim written = app.ProjectManager.Project.ResourceManager.GetResources(GetType(IP2BacnetAnalogValueResource), True).Cast(Of IP2BacnetAnalogValueResource)().Single()
+                Dim read = app.DevicePlatform.Device.GetService(Of Braretix.Network.Data.Bacnet.Services.IBacnetService)().CreateReadPropertyHelper().ReadObjectProperties(
+                    {Braretix.Network.Data.Bacnet.PropertyIdentifier.PresentValue, Braretix.Network.Data.Bacnet.PropertyIdentifier.StatusFlags}.Select(Function(p) New Braretix.Network.Data.Bacnet.ObjectPropertyReference(written.GetObjectIdentifier(), p)).ToList())
+                Assert.Equal(21.0F, CSng(read.Single(Function(r) r.Key.PropertyIdentifier = Braretix.Network.Data.Bacnet.PropertyIdentifier.PresentValue).Value))
+                Assert.Empty(CType(read.Single(Function(r) r.Key.PropertyIdentifier = Braretix.Network.Data.Bacnet.PropertyIdentifier.StatusFlags).Value, IEnumerable))
 
                 Assert.True(app.ExportProjectToFile(file, False)) ' File > Export
                 app.CloseProject(False)
@@ -149,13 +155,18 @@ Public Class ResourceTreeIP2Tests
                 Dim schedule = resources.GetResources(GetType(IP2BacnetScheduleResource), True).Cast(Of IP2BacnetScheduleResource)().Single()
                 Dim before = schedule.XmlConfiguration.Value
                 Dim schedulerEnabled As Boolean = False
+                Dim loadedTicks As Integer = 0
                 Using editor As New System.Windows.Forms.Timer() With {.Interval = 500}
                     AddHandler editor.Tick, Sub()
                                                 Dim window = Application.OpenForms.OfType(Of Braretix.Scheduler.Main)().FirstOrDefault(Function(f) f.Visible)
-                                                If window Is Nothing OrElse Application.OpenForms.OfType(Of Braretix.Scheduler.LoadingData)().Any(Function(f) f.Visible) Then Return
+                                                If window Is Nothing OrElse Application.OpenForms.OfType(Of Braretix.Scheduler.LoadingData)().Any() Then Return
+                                                Dim platform = CType(window.Controls.Find("MainControl1", True).Single(), Braretix.Scheduler.MainControl).Scheduler.PlatForm
+                                                ' Loaded, and one tick later: the loading dialog's loop, inside the window's Shown, has ended.
+                                                If platform?.DataManager?.SelectedDataObject Is Nothing Then Return
+                                                loadedTicks += 1
+                                                If loadedTicks < 2 Then Return
                                                 editor.Stop()
                                                 schedulerEnabled = window.Enabled
-                                                Dim platform = CType(window.Controls.Find("MainControl1", True).Single(), Braretix.Scheduler.MainControl).Scheduler.PlatForm
                                                 Dim edited = CType(platform.DataManager.SelectedDataObject, Braretix.Scheduler.Model.Data.Schedule)
                                                 edited.DefaultValue = 5.0F
                                                 platform.WriteScheduleToDatabase(edited)
