@@ -32,8 +32,9 @@ Public Class XifFileTests
             ' The object's members are linked to it; a variable without "@" belongs to no object.
             Assert.Equal(2, read.LonMarkObjects(0).NetworkVariables.Count)
             Assert.Equal(-1, read.NetworkVariables(2).LonMarkObjectNumber)
-            ' Written a second time, the text is the same.
-            Assert.Equal(File.ReadAllText(path), read.GetXifDefinition())
+            ' Written a second time, the text is the same but for the time it was written at.
+            Dim untimed = Function(xif As String) Text.RegularExpressions.Regex.Replace(xif, "\d\d:\d\d:\d\d", "")
+            Assert.Equal(untimed(File.ReadAllText(path)), untimed(read.GetXifDefinition()))
         End Using
     End Sub
 
