@@ -66,6 +66,7 @@ Public Class GfxLonBuildTests
                 Application.DoEvents()
                 Assert.Empty(dialogs)
                 Assert.True(built, If(built, "", String.Join(Environment.NewLine, app.DevicePlatform.Compiler.Output.Errors.Select(Function(e) e.Message))))
+                Assert.DoesNotContain(app.DevicePlatform.Compiler.Output.Errors, Function(e) e.Severity = Braretix.Gpl.Model.Compilation.ErrorSeverity.Critical)
                 Dim statistics = CType(main.Controls.Find("lvwStatistics", True).Single(), ListView).Items.Cast(Of ListViewItem)().Select(Function(i) i.Text).ToList()
                 Assert.Contains(statistics, Function(line) line.StartsWith("Code space usage:"))
             End Sub)

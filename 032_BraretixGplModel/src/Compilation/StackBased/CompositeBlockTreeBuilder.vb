@@ -111,7 +111,7 @@ Namespace Compilation.StackBased
 
             BuildBlockAndLinks(Nothing, block, Nothing, Nothing, False, 0)
           End If
-        ElseIf output IsNot Nothing AndAlso output.IsConnectedPhysically() Then
+        ElseIf output IsNot Nothing AndAlso CType(output, IOutputPort).IsConnectedPhysically() Then
           Dim theLink As Link = output.GetIncomingLink()
           If theLink IsNot Nothing Then
             ' The output buffer gives the exported output a block and an input port through which
