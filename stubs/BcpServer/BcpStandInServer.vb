@@ -5,8 +5,8 @@
 ' node info (a LON station's tree: its devices with their LON attributes), device state, slot rename (a LON device's network variables), database object value (a node's Slot elements), device property read, station file list, read, write and delete; and the BACnet field bus services ReadProperty, WriteProperty,
 ' ReadPropertyMultiple, AtomicReadFile and AtomicWriteFile (stream access) on the station's devices, whose program
 ' objects carry out the program changes written to them, and ConfirmedPrivateTransfer from the device's private services;
-' the LON field bus services GetDeviceState (the device's state), GetDeviceTemplate (its DeviceTemplate element) and ReadFtp
-' (its DeviceFile elements by file index).
+' the LON field bus services GetDeviceState (the device's state), GetDeviceTemplate (its DeviceTemplate element), ReadFtp
+' (its DeviceFile elements by file index) and WriteFtp (kept in those elements while the stand-in runs).
 ' A field bus request before login, or a write from a user who may not write, gets the device's BACnet error. Other
 ' field bus services are answered ServiceNotImplemented.
 Imports System.Net
@@ -36,6 +36,7 @@ Public Class BcpStandInServer
     Private Const LonGetDeviceStateService As Integer = 2
     Private Const LonGetDeviceTemplateService As Integer = 20
     Private Const LonReadFtpService As Integer = 6
+    Private Const LonWriteFtpService As Integer = 7
 
     Private ReadOnly m_Station As BcpStation
     Private ReadOnly m_Listener As TcpListener
@@ -144,6 +145,7 @@ Public Class BcpStandInServer
             Array.Copy(payload, 16, lonMembers, 0, lonMembers.Length)
             If lonService = LonGetDeviceStateService Then Return AnswerLonDeviceState(Decode(Of Lon.GetDeviceStateRequest)(lonMembers))
             If lonService = LonReadFtpService Then Return AnswerLonReadFtp(Decode(Of Lon.ReadFtpRequest)(lonMembers))
+            If lonService = LonWriteFtpService Then Return AnswerLonWriteFtp(Decode(Of Lon.WriteFtpRequest)(lonMembers))
             If lonService = LonGetDeviceTemplateService Then Return AnswerLonDeviceTemplate(Decode(Of Lon.GetDeviceTemplateRequest)(lonMembers))
         End If
 
@@ -189,6 +191,23 @@ Public Class BcpStandInServer
         Return LonAnswer(PduType.Response, LonReadFtpService, New Lon.ReadFtpSuccessResponse With {
             .NetworkInterfaceName = request.NetworkInterfaceName, .DeviceHandle = request.DeviceHandle, .DeviceSubnetId = request.DeviceSubnetId,
             .DeviceNodeId = request.DeviceNodeId, .Data = data.Skip(request.StartPosition).Take(request.BufferLength).ToArray()})
+    End Function
+
+    ''' <summary>A write to a LON device's file (FTP): the bytes are kept from StartPosition in its DeviceFile element of that index (made if missing).</summary>
+    Private Function AnswerLonWriteFtp(request As Lon.WriteFtpRequest) As Byte()
+        Dim device As XElement = m_Station.FindNode(request.DeviceHandle)
+        If device Is Nothing OrElse device.Name <> "Dev" Then Return LonAnswer(PduType.Error, LonWriteFtpService, New Lon.FieldBusErrorResponse With {.ResponseCode = Lon.FieldBusResponseCode.Failed})
+        Dim file As XElement = device.Elements("DeviceFile").FirstOrDefault(Function(x) CInt(x.Attribute("instance")) = request.FileIndex)
+        If file Is Nothing Then
+            file = New XElement("DeviceFile", New XAttribute("instance", request.FileIndex), New XAttribute("value", ""))
+            device.Add(file)
+        End If
+        Dim data As Byte() = FromHex(CStr(file.Attribute("value")))
+        If data.Length < request.StartPosition + request.Data.Length Then Array.Resize(data, request.StartPosition + request.Data.Length)
+        Array.Copy(request.Data, 0, data, request.StartPosition, request.Data.Length)
+        file.SetAttributeValue("value", BitConverter.ToString(data).Replace("-", ""))
+        Return LonAnswer(PduType.Response, LonWriteFtpService, New Lon.FieldBusSuccessResponse With {
+            .NetworkInterfaceName = request.NetworkInterfaceName, .DeviceHandle = request.DeviceHandle, .DeviceSubnetId = request.DeviceSubnetId, .DeviceNodeId = request.DeviceNodeId})
     End Function
 
     ''' <summary>Payload of a LON field bus response: service class, 1, PDU type, service, response code, then the encoded object.</summary>

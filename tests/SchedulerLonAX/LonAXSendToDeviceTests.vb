@@ -1,0 +1,51 @@
+Imports System.Net
+Imports System.Net.Sockets
+Imports System.Windows.Forms
+Imports Braretix.Plugin
+Imports Braretix.Scheduler.Model.Data.Lon
+Imports Braretix.Scheduler.Model.Enums
+
+''' <summary>
+''' The Scheduler (part 011) on the BCP stand-in's LON station (stubs/BcpServer) as its LonWorks AX server type opens it: a weekly
+''' schedule of Controller1 is sent to the device by LON file transfer and read back from it.
+''' </summary>
+Public Class LonAXSendToDeviceTests
+
+    <Fact>
+    Public Sub WeeklyScheduleSentToControllerOneIsReadBack()
+        Dim listener As New TcpListener(IPAddress.Loopback, 0)
+        listener.Start()
+        Dim port As Integer = CType(listener.LocalEndpoint, IPEndPoint).Port
+        listener.Stop()
+        Dim folder As String = Path.GetFullPath(Path.Combine(ProgramRun.Beside(""), "..", "..", "..", "stubs", "BcpServer", "bin", "Debug"))
+        Dim standIn = Process.Start(New ProcessStartInfo("mono", String.Format("""{0}"" --port {1} --station ""{2}""", Path.Combine(folder, "BcpServer.exe"), port, Path.Combine(folder, "LonStandIn.xml"))) With {.UseShellExecute = False, .RedirectStandardOutput = True})
+        standIn.StandardOutput.ReadLine()
+        Braretix.Scheduler.SchedulerApplicationRuntimeManager.InitializeDll(New String() {}, True)
+        Try
+            Dim context = ObjectServerCreator.CreateAndOpenLonAXObjectServer(New Dictionary(Of String, String) From {
+                {"serverendpoint", "127.0.0.1:" & port}, {"username", "admin"}, {"password", "admin"}, {"autoloadnetworktree", "true"}})
+            Using form As New Braretix.Scheduler.Main()
+                form.Show()
+                Application.DoEvents()
+                Dim app = Braretix.Scheduler.SchedulerApplication.Instance
+                app.ConnectToDevice(CType(context.Server, Braretix.Network.Data.Lon.AX.AXObjectServer).Networks("LON").DeviceFolders("Floor 1").Devices("Controller1"), False, False, False)
+                Application.DoEvents()
+                Dim platform = app.PlatForm
+                Dim schedule = CType(platform.DataManager.Schedules(0), LonSchedule)
+                schedule.WeekSchedule.DaySchedules(DayOfWeek.Monday).DaySchedule.Add(New LonTimeValue(schedule, #8:00:00 AM#, 1))
+                schedule.WeekSchedule.DaySchedules(DayOfWeek.Monday).DaySchedule.Add(New LonTimeValue(schedule, #5:30:00 PM#, 0))
+                platform.WriteDataToDevice(DataCheckResults.NothingChanged)
+
+                platform.DataManager.Clear()
+                platform.ReadDataFromDevice()
+                Dim monday = platform.DataManager.Schedules(0).WeekSchedule.DaySchedules(DayOfWeek.Monday).DaySchedule
+                Assert.Equal({"08:00 Unoccupied", "17:30 Occupied"}, monday.Cast(Of Braretix.Scheduler.Model.Data.TimeValue)().Where(Function(t) Not t.EndOfPeriod).Select(Function(t) String.Format("{0:00}:{1:00} {2}", t.Time.Hour, t.Time.Minute, t.Value)))
+            End Using
+            context.Server.CloseConnection()
+        Finally
+            Braretix.Scheduler.SchedulerApplication.Instance?.Dispose()
+            standIn.Kill()
+        End Try
+    End Sub
+
+End Class
