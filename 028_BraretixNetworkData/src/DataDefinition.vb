@@ -703,6 +703,15 @@ Partial Public MustInherit Class DataObjectServer
 
     Public MustOverride ReadOnly Property Networks As GenericNetworkObjectCollection(Of Network)
 
+    ''' <summary>
+    ''' As for a device, the access key value is the server's path.
+    ''' </summary>
+    Private ReadOnly Property IObjectServer_AccessKeyValue As String Implements IObjectServer.AccessKeyValue
+        Get
+            Return Path
+        End Get
+    End Property
+
     Public Shared Function GetInvalidNameChars() As Char()
         ' A new array is returned on each call, so callers may change it without affecting
         ' others.

@@ -24,7 +24,7 @@ Public Class DynamicDevice
         End Get
     End Property
 
-    Public Overridable ReadOnly Property AccessKeyValue As String Implements IDevice.AccessKeyValue
+    Public Overridable ReadOnly Property AccessKeyValue As String Implements IObjectServer.AccessKeyValue, IDevice.AccessKeyValue
         Get
             ' Follows Path, so the key changes when the owner or the connection service
             ' changes.

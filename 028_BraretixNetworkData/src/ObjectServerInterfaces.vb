@@ -5,6 +5,12 @@ Imports Braretix.Network.Data.Services
 ''' </summary>
 Public Interface IObjectServer
     Inherits INetworkObject, IConnectionService
+
+    ''' <summary>
+    ''' The key under which access to the server is granted.
+    ''' </summary>
+    ReadOnly Property AccessKeyValue As String
+
 End Interface
 
 ''' <summary>

@@ -590,6 +590,18 @@ Namespace Shapes
   Public Class ShapeCollection
     Inherits PowerList(Of Shape)
 
+    ''' <summary>
+    ''' The data the memory-element ports of a composite's SmartVue readers and writers carry: a condition is Boolean,
+    ''' a register a Value, the register's update flag Digital. Each member is the code of the memory element that
+    ''' carries such data (the same on BACnet and IP controllers), so the generic SmartVue blocks pass it as their
+    ''' memory element.
+    ''' </summary>
+    Public Enum PortDataTypes
+      [Boolean] = Compilation.Bacnet.BacnetMemoryElement.SmartVueCondition
+      Value = Compilation.Bacnet.BacnetMemoryElement.SmartVueRegister
+      Digital = Compilation.Bacnet.BacnetMemoryElement.SmartVueRegisterUpdate
+    End Enum
+
     Public Sub New()
       MyBase.New()
     End Sub

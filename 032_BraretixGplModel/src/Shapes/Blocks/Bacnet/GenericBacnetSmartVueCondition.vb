@@ -58,9 +58,9 @@ Namespace Shapes.Blocks.Bacnet
     End Sub
 
     Private Sub CreatePorts()
-      ' Input and output both use SmartVueCondition.
-      CreateMemoryElementInput("Input", Compilation.Bacnet.BacnetMemoryElement.SmartVueCondition, False)
-      CreateMemoryElementOutput("Output", Compilation.Bacnet.BacnetMemoryElement.SmartVueCondition)
+      ' Input and output both use MeasurementUnits.Disabled.
+      CreateMemoryElementInput("Input", Braretix.Network.Data.MeasurementUnits.Disabled, False)
+      CreateMemoryElementOutput("Output", Braretix.Network.Data.MeasurementUnits.Disabled)
     End Sub
 
     Public Overrides Function Clone() As Braretix.Gpl.Model.Shapes.Shape

@@ -69,10 +69,10 @@ Namespace Shapes.Blocks.Bacnet
     End Sub
 
     Private Sub CreatePorts()
-      ' The value ports use SmartVueRegister, while Update uses SmartVueRegisterUpdate.
-      CreateMemoryElementInput("Input", Compilation.Bacnet.BacnetMemoryElement.SmartVueRegister, False)
-      CreateMemoryElementOutput("Output", Compilation.Bacnet.BacnetMemoryElement.SmartVueRegister)
-      CreateMemoryElementOutput("Update", Compilation.Bacnet.BacnetMemoryElement.SmartVueRegisterUpdate)
+      ' The value ports use NumberOfWords, while Update uses ResetCount.
+      CreateMemoryElementInput("Input", Braretix.Network.Data.MeasurementUnits.NumberOfWords, False)
+      CreateMemoryElementOutput("Output", Braretix.Network.Data.MeasurementUnits.NumberOfWords)
+      CreateMemoryElementOutput("Update", Braretix.Network.Data.MeasurementUnits.ResetCount)
     End Sub
 
     Public Overrides Function Clone() As Braretix.Gpl.Model.Shapes.Shape

@@ -299,8 +299,8 @@ Namespace Shapes.Blocks.IP
         Private Sub CreatePorts()
             ' These are Boolean memory-element ports named Input and Output, matching the lookups
             ' in the port properties.
-            MyBase.CreateMemoryElementInput("Input", Compilation.IP.IPMemoryElement.SmartVueCondition, False)
-            MyBase.CreateMemoryElementOutput("Output", Compilation.IP.IPMemoryElement.SmartVueCondition)
+            MyBase.CreateMemoryElementInput("Input", Shapes.PortDataTypes.Boolean, False)
+            MyBase.CreateMemoryElementOutput("Output", Shapes.PortDataTypes.Boolean)
         End Sub
 
         ''' <summary>
@@ -419,9 +419,9 @@ Namespace Shapes.Blocks.IP
 
         Private Sub CreatePorts()
             ' The value ports carry Value data, while Update carries Digital data.
-            MyBase.CreateMemoryElementInput("Input", Compilation.IP.IPMemoryElement.SmartVueRegister, False)
-            MyBase.CreateMemoryElementOutput("Output", Compilation.IP.IPMemoryElement.SmartVueRegister)
-            MyBase.CreateMemoryElementOutput("Update", Compilation.IP.IPMemoryElement.SmartVueRegisterUpdate)
+            MyBase.CreateMemoryElementInput("Input", Shapes.PortDataTypes.Value, False)
+            MyBase.CreateMemoryElementOutput("Output", Shapes.PortDataTypes.Value)
+            MyBase.CreateMemoryElementOutput("Update", Shapes.PortDataTypes.Digital)
         End Sub
 
         ''' <summary>
