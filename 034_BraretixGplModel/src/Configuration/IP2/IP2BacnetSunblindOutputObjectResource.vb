@@ -36,34 +36,22 @@ Namespace Configuration.IP2
         Public Const BacnetSunblindOutputObjectReliabilityBindingName As String = "BacnetSunblindOutputObjectReliability"
 
         <NonSerialized>
-        Private m_BindingOwnerGuid As String
-
-        <NonSerialized>
-        Private m_BindingManager As IP2ResourceBindingManager
-
-        <NonSerialized>
-        Private m_ConfigurationDataHandler As IP2ResourceConfigurationDataHandler
-
-        <NonSerialized>
         Private m_Bindings As IP2ObjectAndReliabilityBindings
 
         Public Sub New(index As Integer)
             MyBase.New(index)
-            m_ConfigurationDataHandler = New IP2ResourceGenericConfigurationDataHandler(Of IP2SunblindOutputObjectGfxConfigurationAnalyzer)(Me)
-            InitializeBindingManager()
+            InitializeBindings()
         End Sub
 
         Protected Sub New(info As SerializationInfo, context As StreamingContext)
             MyBase.New(info, context)
             ' NonSerialized fields are not restored by deserialization.
-            m_ConfigurationDataHandler = New IP2ResourceGenericConfigurationDataHandler(Of IP2SunblindOutputObjectGfxConfigurationAnalyzer)(Me)
-            InitializeBindingManager()
+            InitializeBindings()
         End Sub
 
-        Private Sub InitializeBindingManager()
-            m_BindingOwnerGuid = IP2BindingManagementResource.GenerateBindingOwnerGuid()
-            m_BindingManager = New IP2ResourceBindingManager(Me)
-            m_Bindings = New IP2ObjectAndReliabilityBindings(Me, m_BindingManager, Function() FormatParameters, BacnetSunblindOutputObjectBindingName, BacnetSunblindOutputObjectReliabilityBindingName, "WriteSunblindOutputObject")
+        Private Sub InitializeBindings()
+            m_Bindings = New IP2ObjectAndReliabilityBindings(Me, New IP2ResourceGenericConfigurationDataHandler(Of IP2SunblindOutputObjectGfxConfigurationAnalyzer)(Me),
+                                                             Function() FormatParameters, BacnetSunblindOutputObjectBindingName, BacnetSunblindOutputObjectReliabilityBindingName, "WriteSunblindOutputObject")
         End Sub
 
         Private ReadOnly Property FormatParameters As Dictionary(Of String, ComponentFormatParameter) Implements IComponentFormatParameterProvider.FormatParameters
@@ -85,19 +73,19 @@ Namespace Configuration.IP2
 
         Private ReadOnly Property IBindingOwner_Guid As String Implements IBindingOwner.Guid
             Get
-                Return m_BindingOwnerGuid
+                Return m_Bindings.OwnerGuid
             End Get
         End Property
 
         Public ReadOnly Property BindingManager As IP2ResourceBindingManager
             Get
-                Return m_BindingManager
+                Return m_Bindings.BindingManager
             End Get
         End Property
 
         Public ReadOnly Property ConfigurationDataHandler As IP2ResourceConfigurationDataHandler Implements IIP2Resource.ConfigurationDataHandler
             Get
-                Return m_ConfigurationDataHandler
+                Return m_Bindings.ConfigurationDataHandler
             End Get
         End Property
 
@@ -113,43 +101,24 @@ Namespace Configuration.IP2
 
         Protected Overrides Sub GetObjectData(info As SerializationInfo, context As StreamingContext)
             MyBase.GetObjectData(info, context)
-            info.AddValue(NameOf(m_BindingOwnerGuid), m_BindingOwnerGuid)
+            m_Bindings.AddOwnerGuid(info)
         End Sub
 
         Protected Overrides Sub SetObjectData(info As SerializationInfo)
             MyBase.SetObjectData(info)
-            Dim bindingScopeName As String = Nothing
-            SerializationTools.TryGetElementInSerializationInfo(info, NameOf(m_BindingOwnerGuid), bindingScopeName, String.Empty)
-            If Not String.IsNullOrEmpty(bindingScopeName) Then
-                m_BindingOwnerGuid = bindingScopeName
-            End If
+            m_Bindings.ReadOwnerGuid(info)
         End Sub
 
         Public Function ProvideWriteRequests() As List(Of IP2ConfigurationRequest) Implements IIP2Resource.ProvideWriteRequests
-            Dim writeRequests As New List(Of IP2ConfigurationRequest)
-            Dim deviceConfigurationRequest As IP2ConfigurationRequest = Me.CreateDeviceConfigurationWriteRequest()
-            If deviceConfigurationRequest IsNot Nothing Then
-                writeRequests.Add(deviceConfigurationRequest)
-            End If
-            Return writeRequests
+            Return ListOf(Me.CreateDeviceConfigurationWriteRequest())
         End Function
 
         Public Function ProvideReadRequests() As List(Of IP2ConfigurationRequest) Implements IIP2Resource.ProvideReadRequests
-            Dim readRequests As New List(Of IP2ConfigurationRequest)
-            Dim deviceConfigurationRequest As IP2ConfigurationRequest = Me.CreateDeviceConfigurationReadRequest()
-            If deviceConfigurationRequest IsNot Nothing Then
-                readRequests.Add(deviceConfigurationRequest)
-            End If
-            Return readRequests
+            Return ListOf(Me.CreateDeviceConfigurationReadRequest())
         End Function
 
         Public Function ProvideDeleteRequests() As List(Of IP2ConfigurationRequest) Implements IIP2Resource.ProvideDeleteRequests
-            Dim deleteRequests As New List(Of IP2ConfigurationRequest)
-            Dim deviceConfigurationDeleteRequest As IP2ConfigurationRequest = Me.CreateDeviceConfigurationDeleteRequest()
-            If deviceConfigurationDeleteRequest IsNot Nothing Then
-                deleteRequests.Add(deviceConfigurationDeleteRequest)
-            End If
-            Return deleteRequests
+            Return ListOf(Me.CreateDeviceConfigurationDeleteRequest())
         End Function
 
 

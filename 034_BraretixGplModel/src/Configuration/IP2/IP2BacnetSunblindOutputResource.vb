@@ -65,30 +65,15 @@ Namespace Configuration.IP2
         End Property
 
         Public Function ProvideWriteRequests() As List(Of IP2ConfigurationRequest) Implements IIP2Resource.ProvideWriteRequests
-            Dim writeRequests As New List(Of IP2ConfigurationRequest)
-            Dim deviceConfigurationRequest As IP2ConfigurationRequest = Me.CreateDeviceConfigurationWriteRequest()
-            If deviceConfigurationRequest IsNot Nothing Then
-                writeRequests.Add(deviceConfigurationRequest)
-            End If
-            Return writeRequests
+            Return ListOf(Me.CreateDeviceConfigurationWriteRequest())
         End Function
 
         Public Function ProvideReadRequests() As List(Of IP2ConfigurationRequest) Implements IIP2Resource.ProvideReadRequests
-            Dim readRequests As New List(Of IP2ConfigurationRequest)
-            Dim deviceConfigurationRequest As IP2ConfigurationRequest = Me.CreateDeviceConfigurationReadRequest()
-            If deviceConfigurationRequest IsNot Nothing Then
-                readRequests.Add(deviceConfigurationRequest)
-            End If
-            Return readRequests
+            Return ListOf(Me.CreateDeviceConfigurationReadRequest())
         End Function
 
         Public Function ProvideDeleteRequests() As List(Of IP2ConfigurationRequest) Implements IIP2Resource.ProvideDeleteRequests
-            Dim deleteRequests As New List(Of IP2ConfigurationRequest)
-            Dim deviceConfigurationDeleteRequest As IP2ConfigurationRequest = Me.CreateDeviceConfigurationDeleteRequest()
-            If deviceConfigurationDeleteRequest IsNot Nothing Then
-                deleteRequests.Add(deviceConfigurationDeleteRequest)
-            End If
-            Return deleteRequests
+            Return ListOf(Me.CreateDeviceConfigurationDeleteRequest())
         End Function
 
         ''' <summary>
