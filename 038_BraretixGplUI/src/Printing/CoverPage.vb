@@ -129,6 +129,7 @@ Namespace Printing
         ''' Handle a event in printing 
         ''' </summary>
         Private Sub m_PrintDocument_PrintPage(ByVal sender As Object, ByVal e As System.Drawing.Printing.PrintPageEventArgs) Handles m_PrintDocument.PrintPage
+            Braretix.Gpl.Graphics.Edit.Images.PrintDocument.UsePrinterPoints(e.Graphics)
 
             ' All positions below are offsets from the printable area's top, left and bottom
             ' edges, so margins move the whole layout.

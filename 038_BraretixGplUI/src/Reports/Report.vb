@@ -521,6 +521,7 @@ Public Class Report
     ''' </summary>
     ''' <remarks>If a page is drawn, PrintPageEventArgs.HasMorePages must be true</remarks>
     Private Sub m_PrintDocument_PrintPage(sender As Object, e As PrintPageEventArgs) Handles m_PrintDocument.PrintPage
+        Braretix.Gpl.Graphics.Edit.Images.PrintDocument.UsePrinterPoints(e.Graphics)
         ' With no subreports, HasMorePages stays False and the job ends after one page without the
         ' header.
         If m_Subreports.Count = 0 Then

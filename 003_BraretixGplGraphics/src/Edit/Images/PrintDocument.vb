@@ -222,6 +222,7 @@ Public Class PrintDocument
       e.Graphics.Clear(Color.White)
       e.Graphics.ResetClip()
       e.Graphics.ResetTransform()
+      UsePrinterPoints(e.Graphics)
 
       Dim printRect As Rectangle = Rectangle.Round(m_Pages.Item(m_CurrentPageIndex).Bounds)
 
@@ -235,6 +236,7 @@ Public Class PrintDocument
          ' outside the diagram clip.
          e.Graphics.ResetClip()
          e.Graphics.ResetTransform()
+         UsePrinterPoints(e.Graphics)
 
          ' The " (000, 000)" sample sizes the box to fit labels up to three-digit row and column
          ' numbers. The box is anchored bottom-right at the page bounds minus the hard margins.
@@ -250,6 +252,20 @@ Public Class PrintDocument
          e.HasMorePages = m_CurrentPageIndex < m_Pages.Count
       End Using
       e.Graphics.ResetClip()
+   End Sub
+
+   ''' <summary>
+   ''' Mono's printer page (libgdiplus's PostScript surface, the one page without visible bounds) counts in points,
+   ''' and libgdiplus draws text there in points whatever the page unit, while shapes follow the 1/100 inch of the
+   ''' Display unit: text landed 100/72 times too far and too large, past the right and bottom of the paper. Such
+   ''' a page is drawn in points scaled to 1/100 inch, which shapes and text both follow. Other pages are left as
+   ''' they are.
+   ''' </summary>
+   Public Shared Sub UsePrinterPoints(g As System.Drawing.Graphics)
+      If g.VisibleClipBounds.IsEmpty Then
+         g.PageUnit = GraphicsUnit.Point
+         g.Transform = New Drawing2D.Matrix(0.72F, 0, 0, 0.72F, 0, 0)
+      End If
    End Sub
 
    Private Function GetFitPercent() As Single
