@@ -1615,7 +1615,46 @@ Namespace Infragistics.Win.UltraWinToolbars
         End Sub
         Public Sub LoadComponentSettings()
         End Sub
+        ''' <summary>
+        ''' Shows the customize dialog: its Toolbars page lists the toolbars of the toolbar list (checking one shows
+        ''' it), its Commands page the tools shown in the customizer by category. BeforeDisplayCustomizeDialog gets
+        ''' the form first and may cancel it.
+        ''' </summary>
         Public Sub Customize()
+            Using form As New Form() With {.Text = "Customize", .FormBorderStyle = FormBorderStyle.FixedDialog, .MinimizeBox = False, .MaximizeBox = False,
+                                           .StartPosition = FormStartPosition.CenterParent, .ClientSize = New Size(460, 360)}
+                Dim tabs As New TabControl() With {.Name = "tabCustomize", .Location = New Point(8, 8), .Size = New Size(444, 308)}
+                Dim toolbars As New CheckedListBox() With {.Name = "lstToolbars", .Dock = DockStyle.Fill, .CheckOnClick = True}
+                For Each toolbar In Me.Toolbars.Cast(Of UltraToolbar)().Where(Function(t) t.ShowInToolbarList)
+                    toolbars.Items.Add(toolbar.Text, toolbar.Visible)
+                Next
+                AddHandler toolbars.ItemCheck, Sub(s, e) Me.Toolbars.Cast(Of UltraToolbar)().Where(Function(t) t.ShowInToolbarList).ElementAt(e.Index).Visible = (e.NewValue = CheckState.Checked)
+                Dim toolbarsPage As New TabPage("Toolbars")
+                toolbarsPage.Controls.Add(toolbars)
+                Dim commands = Me.Tools.Cast(Of ToolBase)().Where(Function(t) t.SharedProps.ShowInCustomizer).ToList()
+                Dim categoryOf = Function(t As ToolBase) If(String.IsNullOrEmpty(t.SharedProps.Category), "Unassigned", t.SharedProps.Category)
+                Dim categories As New ListBox() With {.Name = "lstCategories", .Location = New Point(6, 24), .Size = New Size(170, 250)}
+                categories.Items.AddRange(commands.Select(categoryOf).Distinct().OrderBy(Function(c) c).ToArray())
+                Dim commandList As New ListBox() With {.Name = "lstCommands", .Location = New Point(184, 24), .Size = New Size(244, 250)}
+                AddHandler categories.SelectedIndexChanged, Sub(s, e)
+                                                                 commandList.Items.Clear()
+                                                                 For Each tool In commands.Where(Function(t) categoryOf(t) = CStr(categories.SelectedItem))
+                                                                     commandList.Items.Add(If(tool.SharedProps.CustomizerCaption, If(tool.SharedProps.Caption, tool.Key)).Replace("&", ""))
+                                                                 Next
+                                                             End Sub
+                Dim commandsPage As New TabPage("Commands")
+                commandsPage.Controls.AddRange(New Control() {New Label() With {.Text = "Categories:", .Location = New Point(6, 6), .AutoSize = True}, categories,
+                                                              New Label() With {.Text = "Commands:", .Location = New Point(184, 6), .AutoSize = True}, commandList})
+                tabs.TabPages.AddRange({toolbarsPage, commandsPage})
+                If categories.Items.Count > 0 Then categories.SelectedIndex = 0
+                Dim close As New Button() With {.Text = "Close", .DialogResult = DialogResult.OK, .Location = New Point(377, 326)}
+                form.Controls.AddRange(New Control() {tabs, close})
+                form.AcceptButton = close
+                form.CancelButton = close
+                Dim args As New BeforeDisplayCustomizeDialogEventArgs(form)
+                RaiseEvent BeforeDisplayCustomizeDialog(Me, args)
+                If Not args.Cancel Then form.ShowDialog(If(m_Container IsNot Nothing, m_Container.FindForm(), Nothing))
+            End Using
         End Sub
         Public Event BeforeToolbarListDropdown As BeforeToolbarListDropdownEventHandler
         Public Event BeforeDisplayCustomizeDialog As BeforeDisplayCustomizeDialogEventHandler
