@@ -879,7 +879,8 @@ Namespace Infragistics.Win.UltraWinTree
             If t IsNot Nothing AndAlso Not t.OnNodeAdding(node) Then Return
             Inner.Insert(index, node)
             node.Attached()
-            If t IsNot Nothing AndAlso t.ColumnSetOf(node).Columns.Count > 0 Then t.DrawMode = TreeViewDrawMode.OwnerDrawText
+            ' A node drawn in columns has its text in cells, so a click anywhere on its row selects it.
+            If t IsNot Nothing AndAlso t.ColumnSetOf(node).Columns.Count > 0 Then t.DrawMode = TreeViewDrawMode.OwnerDrawText : t.FullRowSelect = True
             If t IsNot Nothing Then t.OnNodeAdded(node)
         End Sub
         Public Function Insert(index As Integer, key As String, text As String) As UltraTreeNode
