@@ -521,6 +521,10 @@ Namespace Infragistics.Win.UltraWinTree
             Override.Changed = Sub() If Control IsNot Nothing Then Control.ApplyOverride()
             Cells = New CellsCollection(Me)
         End Sub
+        ''' <summary>The node's text (Print Project's cover page takes its title from the project node).</summary>
+        Public Overrides Function ToString() As String
+            Return Text
+        End Function
         Public Sub New(key As String)
             Me.New()
             Me.Key = key
