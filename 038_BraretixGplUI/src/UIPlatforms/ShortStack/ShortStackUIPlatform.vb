@@ -29,6 +29,12 @@ Namespace UIPlatforms.ShortStack
 
 #Region " Public Methods "
 
+        Public Overrides Sub Initialize()
+            MyBase.Initialize()
+
+            RegisterResourceViewers()
+        End Sub
+
         Public Overrides Sub DisplayDeviceInformation()
             Using dialog As DeviceInformation = New DeviceInformation()
                 dialog.Platform = DirectCast(Me.Application.DevicePlatform, ShortStackPlatform)
@@ -238,6 +244,18 @@ Namespace UIPlatforms.ShortStack
 #End Region
 
 #Region " Private Methods "
+
+        Private Sub RegisterResourceViewers()
+            RegisterResourceViewer(New ResourceViewers.ShortStack.HardwareIOsViewer)
+            RegisterResourceViewer(New ResourceViewers.ShortStack.NetworkVariablesViewer)
+            RegisterResourceViewer(New ResourceViewers.ShortStack.VariablesViewer)
+            RegisterResourceViewer(New ResourceViewers.ShortStack.ContantsViewer)
+            RegisterResourceViewer(New ResourceViewers.ShortStack.InternalVariablesViewer)
+            RegisterResourceViewer(New ResourceViewers.ShortStack.PidViewer)
+            RegisterResourceViewer(New ResourceViewers.ShortStack.WirelessInputsViewer)
+            RegisterResourceViewer(New ResourceViewers.ShortStack.VavViewer)
+            RegisterResourceViewer(New ResourceViewers.ShortStack.SmartVueViewer)
+        End Sub
 
         Private Sub ShowObjectTree(ByVal isSelected As Func(Of IDisplayableObject, Boolean))
             Using manager As New ShortStackResourceConfigurationTreeManager(Application)
