@@ -94,19 +94,19 @@ Public MustInherit Class GenericSelectionForm
         End Set
     End Property
 
-    Protected ReadOnly Property ButtonOk() As Button
+    Protected ReadOnly Property ButtonOk() As System.Windows.Forms.Button
         Get
             Return Me.btnOk
         End Get
     End Property
 
-    Protected ReadOnly Property ButtonCancel() As Button
+    Protected ReadOnly Property ButtonCancel() As System.Windows.Forms.Button
         Get
             Return Me.btnCancel
         End Get
     End Property
 
-    Protected ReadOnly Property ButtonAdd() As Button
+    Protected ReadOnly Property ButtonAdd() As System.Windows.Forms.Button
         Get
             Return Me.btnAdd
         End Get
@@ -118,7 +118,7 @@ Public MustInherit Class GenericSelectionForm
         End Get
     End Property
 
-    Protected ReadOnly Property LabelSelectionCount() As Label
+    Protected ReadOnly Property LabelSelectionCount() As System.Windows.Forms.Label
         Get
             Return Me.lbSelectionCount
         End Get

@@ -72,7 +72,8 @@ Public Class IP2StandInDevice
                     Next
                     answer = configurations
                 Case path = "services/gfx/configuration"
-                    answer = New JArray(m_Configurations.Keys)
+                    ' each configuration key with the URIs written under it
+                    answer = New JObject(m_Configurations.Select(Function(c) New JProperty(c.Key, New JArray(c.Value.Select(Function(r) r("url"))))))
                 Case path.StartsWith("services/gfx/configuration/delete")
                     m_Configurations.Remove(path.Substring("services/gfx/configuration/delete".Length).Trim("/"c))
                 Case method = "POST" AndAlso path = "services/bacnet/local/objects/read-property-multiple"
@@ -92,6 +93,9 @@ Public Class IP2StandInDevice
                     answer = body
                 Case method = "GET" AndAlso m_Resources.ContainsKey(path)
                     answer = m_Resources(path)
+                Case method = "GET" AndAlso m_Resources.Keys.Any(Function(k) IsChild(path, k))
+                    ' a collection: each resource kept right under it, by its identifier
+                    answer = New JObject(m_Resources.Where(Function(r) IsChild(path, r.Key)).Select(Function(r) New JProperty(System.Uri.UnescapeDataString(r.Key.Substring(path.Length + 1)), r.Value)))
                 Case method = "DELETE" AndAlso m_Resources.ContainsKey(path)
                     m_Resources.Remove(path)
                 Case Else
@@ -156,6 +160,11 @@ Public Class IP2StandInDevice
     Private Shared Function Tagged(tag As Integer, data As Byte()) As Byte()
         If data.Length < 5 Then Return {CByte(tag << 4 Or data.Length)}.Concat(data).ToArray()
         Return {CByte(tag << 4 Or 5), CByte(data.Length)}.Concat(data).ToArray()
+    End Function
+
+    ''' <summary>True when the resource kept at uri is an element of the collection at path (one more segment).</summary>
+    Private Shared Function IsChild(path As String, uri As String) As Boolean
+        Return uri.StartsWith(path & "/", StringComparison.OrdinalIgnoreCase) AndAlso uri.IndexOf("/"c, path.Length + 1) < 0
     End Function
 
     ''' <summary>A request's URI as the resources are kept: no /api/rest/vN/ before it, no query after it.</summary>
