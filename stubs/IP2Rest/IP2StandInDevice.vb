@@ -89,6 +89,15 @@ Public Class IP2StandInDevice
                     End Select
                 Case method = "PUT" OrElse method = "POST"
                     If path.StartsWith("services/gfx/programs/") Then body("state") = "Stopped" ' loaded, not run yet
+                    If path.StartsWith("services/bacnet/local/objects/") AndAlso TypeOf body Is JObject AndAlso TypeOf If(m_Resources.ContainsKey(path), m_Resources(path), Nothing) Is JObject Then
+                        ' a BACnet object takes the properties written and keeps the others (a schedule's weekly schedule
+                        ' stays when its name is written)
+                        Dim kept = CType(m_Resources(path).DeepClone(), JObject)
+                        For Each written As JProperty In CType(body, JObject).Properties()
+                            kept(written.Name) = written.Value
+                        Next
+                        body = kept
+                    End If
                     m_Resources(path) = body
                     answer = body
                 Case method = "GET" AndAlso m_Resources.ContainsKey(path)
