@@ -52,6 +52,16 @@ Namespace Properties
             End Get
         End Property
 
+        ''' <summary>
+        ''' The element of the given name (the first one; Nothing when none has it), as the BLE profile's
+        ''' services, characteristics and elements are looked up by the names they were added under.
+        ''' </summary>
+        Default Public Overloads ReadOnly Property Item(ByVal name As String) As T
+            Get
+                Return Me.FirstOrDefault(Function(element) element.Name = name)
+            End Get
+        End Property
+
         Public Sub SetOwner(ByVal owner As Object)
             m_Owner = owner
             For Each item As Component In Me.OfType(Of Component)()
