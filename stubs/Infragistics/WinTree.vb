@@ -1371,6 +1371,12 @@ Namespace Infragistics.Win.UltraWinTree
         Public Property HotTrackingNode As UltraTreeNode
         Public Property SelectionBehavior As SelectionBehavior
 
+        ''' <summary>With hot tracking on, the node under the mouse is the hot-tracked node.</summary>
+        Protected Overrides Sub OnMouseMove(e As MouseEventArgs)
+            If Override.HotTracking = DefaultableBoolean.True Then HotTrackingNode = TryCast(GetNodeAt(e.Location), UltraTreeNode)
+            MyBase.OnMouseMove(e)
+        End Sub
+
         Public Sub RefreshSort()
             If Sorted Then Sort()
             Dim active = ActiveNode
