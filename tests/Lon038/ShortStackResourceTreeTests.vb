@@ -7,7 +7,8 @@ Imports Braretix.Network.Win.ObjectTree
 
 ''' <summary>
 ''' GFX on the LNS stand-in's ShortStack controller (Controller2): a network variable added in the resource tree, opened with
-''' Configure... in the Resources Viewer's network variables, is kept in the project saved to the device and opened again.
+''' Configure... in the Resources Viewer's network variables, is kept in the project saved to the device and opened again;
+''' the save writes the toolbox reference information to the device too.
 ''' </summary>
 Public Class ShortStackResourceTreeTests
 
@@ -41,6 +42,9 @@ Public Class ShortStackResourceTreeTests
                 Assert.Equal(1, app.ProjectManager.Project.ResourceManager.GetResources(GetType(ShortStackNetworkVariableInputResource), True).Count)
 
                 Assert.True(app.SaveProject(), "save") ' File > Save
+                Dim files = CType(app.DevicePlatform.Device, Braretix.Network.Data.Device).DatabaseFiles
+                files.Reinitialize() ' read again from the network database
+                Assert.True(files.Contains("GPI_References"), "the toolbox reference information on the device")
                 Assert.True(app.CloseProject(False), "close")
                 Assert.True(app.OpenProject(), "open")
                 Application.DoEvents()

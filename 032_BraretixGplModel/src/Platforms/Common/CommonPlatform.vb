@@ -221,14 +221,14 @@ Namespace Platforms.Common
 			Dim referencesDocument As XmlDocument = Nothing
 
 			Try
-				' Reference data lives on the root device, not on this Device. Any read or XML
+				' Reference data lives in this Device's database files, as the project does. Any read or XML
 				' parse failure is ignored and handled by the fallback below.
-				Dim databaseFileService As IDatabaseFileService = Device.GetRoot.GetService(Of IDatabaseFileService)()
-				If (databaseFileService IsNot Nothing) AndAlso databaseFileService.FileExists(Device.GetRoot, ReferenceInformationFileName) Then
+				Dim databaseFileService As IDatabaseFileService = Device.GetService(Of IDatabaseFileService)()
+				If (databaseFileService IsNot Nothing) AndAlso databaseFileService.FileExists(Device, ReferenceInformationFileName) Then
 					referencesDocument = New XmlDocument()
 					' Decoded as UTF-16 (Encoding.Unicode), matching the encoding used in
 					' SaveReferenceInformationDocument.
-					referencesDocument.LoadXml(Encoding.Unicode.GetString(databaseFileService.ReadFile(Device.GetRoot, ReferenceInformationFileName)))
+					referencesDocument.LoadXml(Encoding.Unicode.GetString(databaseFileService.ReadFile(Device, ReferenceInformationFileName)))
 				End If
 			Catch ex As Exception
 			End Try
@@ -246,21 +246,21 @@ Namespace Platforms.Common
 		Protected Overrides Sub SaveReferenceFile(ByVal reference As ExtensionReference)
 			Dim filename As String = reference.GetValidExtensionName
 
-			Dim databaseFileService As IDatabaseFileService = Device.GetRoot.GetService(Of IDatabaseFileService)()
-			databaseFileService.WriteFile(Device.GetRoot, filename, reference.Data)
+			Dim databaseFileService As IDatabaseFileService = Device.GetService(Of IDatabaseFileService)()
+			databaseFileService.WriteFile(Device, filename, reference.Data)
 		End Sub
 
 		Protected Overrides Sub SaveReferenceInformationDocument(ByVal referenceDocument As XmlDocument)
-			Dim databaseFileService As IDatabaseFileService = Device.GetRoot.GetService(Of IDatabaseFileService)()
+			Dim databaseFileService As IDatabaseFileService = Device.GetService(Of IDatabaseFileService)()
 			' Must stay Encoding.Unicode so GetReferencesXmlDocument can decode it.
-			databaseFileService.WriteFile(Device.GetRoot, ReferenceInformationFileName, Encoding.Unicode.GetBytes(referenceDocument.InnerXml))
+			databaseFileService.WriteFile(Device, ReferenceInformationFileName, Encoding.Unicode.GetBytes(referenceDocument.InnerXml))
 		End Sub
 
 		Public Overrides Function GetReferenceFileData(ByVal reference As ExtensionReferenceBase) As Byte()
 			Dim filename As String = reference.GetValidExtensionName
 
-			Dim databaseFileService As IDatabaseFileService = Device.GetRoot.GetService(Of IDatabaseFileService)()
-			Return databaseFileService.ReadFile(Device.GetRoot, filename)
+			Dim databaseFileService As IDatabaseFileService = Device.GetService(Of IDatabaseFileService)()
+			Return databaseFileService.ReadFile(Device, filename)
 		End Function
 
 
