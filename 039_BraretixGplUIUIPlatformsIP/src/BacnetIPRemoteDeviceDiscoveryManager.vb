@@ -7,7 +7,8 @@ Imports Braretix.Shared.Properties
 
 ''' <summary>
 ''' Discovers the remote BACnet/IP devices seen by the IP controller, and reads their objects, as
-''' jobs of the controller's REST API (version 1, XML). The events are raised on worker threads.
+''' jobs of the controller's REST API (version 1, XML). The events are raised on the owner's thread when one is
+''' given, else on worker threads.
 ''' </summary>
 Public Class BacnetIPRemoteDeviceDiscoveryManager
     Inherits BacnetIPJobManager
@@ -31,6 +32,7 @@ Public Class BacnetIPRemoteDeviceDiscoveryManager
     ''' Devices whose objects wait to be read, in request order; the read worker takes them one by one.
     ''' </summary>
     Private ReadOnly m_ReadQueue As New List(Of KeyValuePair(Of BacnetIPRemoteDeviceInfo, Boolean))
+    Private ReadOnly m_Owner As System.ComponentModel.ISynchronizeInvoke
 
 #End Region
 
@@ -50,6 +52,14 @@ Public Class BacnetIPRemoteDeviceDiscoveryManager
 
     Public Sub New(device As IDevice)
         MyBase.New(device)
+    End Sub
+
+    ''' <summary>
+    ''' The owner (the form showing the devices) gets the events on its thread.
+    ''' </summary>
+    Public Sub New(device As IDevice, owner As System.ComponentModel.ISynchronizeInvoke)
+        MyBase.New(device)
+        m_Owner = owner
     End Sub
 
 #End Region
@@ -101,19 +111,19 @@ Public Class BacnetIPRemoteDeviceDiscoveryManager
             For Each deviceInfo As BacnetIPRemoteDeviceInfo In ReadDevicesFromController()
                 If instanceNumbers Is Nothing OrElse instanceNumbers.Contains(deviceInfo.InstanceNumber.Value) Then
                     count += 1
-                    RaiseEvent DiscoveryProcessDeviceDiscovered(Me, New DeviceDiscoveredEventArgs With {.DeviceInfo = deviceInfo})
+                    OnOwnerThread(Sub() RaiseEvent DiscoveryProcessDeviceDiscovered(Me, New DeviceDiscoveredEventArgs With {.DeviceInfo = deviceInfo}))
                 End If
             Next
         Catch ex As Exception
             m_Logger.Debug("Error reading the discovered BACnet devices.", ex)
-            RaiseEvent ErrorDetected(Me, New DiscoveryErrorEventArgs With {.Message = $"Error reading the discovered BACnet devices: {ex.Message}"})
+            OnOwnerThread(Sub() RaiseEvent ErrorDetected(Me, New DiscoveryErrorEventArgs With {.Message = $"Error reading the discovered BACnet devices: {ex.Message}"}))
         End Try
         Return count
     End Function
 
     Private Sub DevicesDiscoveryWorker(token As CancellationToken)
         Try
-            RaiseEvent DiscoveryProcessProgressChanged(Me, New DiscoveryProgressStateChangedEventArgs With {.State = "Discovering devices...", .Percentage = 0})
+            OnOwnerThread(Sub() RaiseEvent DiscoveryProcessProgressChanged(Me, New DiscoveryProgressStateChangedEventArgs With {.State = "Discovering devices...", .Percentage = 0}))
             Dim request As New GenericXmlBodyPostRequest() With {
                 .ApiVersions = New UInt32() {1},
                 .ResourcePath = StartDevicesDiscoveryRestPath,
@@ -130,22 +140,23 @@ Public Class BacnetIPRemoteDeviceDiscoveryManager
             m_Logger.Trace("Devices discovery canceled.")
         Catch ex As Exception
             m_Logger.Debug("Error discovering the BACnet devices.", ex)
-            RaiseEvent ErrorDetected(Me, New DiscoveryErrorEventArgs With {.Message = $"Error discovering the BACnet devices: {ex.Message}"})
+            OnOwnerThread(Sub() RaiseEvent ErrorDetected(Me, New DiscoveryErrorEventArgs With {.Message = $"Error discovering the BACnet devices: {ex.Message}"}))
         Finally
-            RaiseEvent DiscoveryProcessFinished(Me, EventArgs.Empty)
+            OnOwnerThread(Sub() RaiseEvent DiscoveryProcessFinished(Me, EventArgs.Empty))
         End Try
     End Sub
 
     Private Sub AnnounceDevices()
         For Each deviceInfo As BacnetIPRemoteDeviceInfo In ReadDevicesFromController()
-            RaiseEvent DiscoveryProcessDeviceDiscovered(Me, New DeviceDiscoveredEventArgs With {.DeviceInfo = deviceInfo})
+            OnOwnerThread(Sub() RaiseEvent DiscoveryProcessDeviceDiscovered(Me, New DeviceDiscoveredEventArgs With {.DeviceInfo = deviceInfo}))
         Next
     End Sub
 
     Private Function ReadDevicesFromController() As IEnumerable(Of BacnetIPRemoteDeviceInfo)
         Dim response = Device.GetService(Of IRestCommunicationService)().SendGetRequest(Of List(Of String))(DiscoveredDevicesRestPath, 1UI)
         Dim group As New BacnetIPRemoteDeviceGroupInfo("RemoteDevices")
-        ObjectXmlHelper.ReadFromXml(group, response.Content)
+        ' The devices come as plain Device elements: their types are resolved by the model's element names.
+        ObjectXmlHelper.ReadFromXml(group, response.Content, New XmlTypeNameResolver(GetType(BacnetIPRemoteDeviceInfo).Assembly))
         Return group.RemoteDevices.Value.ToList()
     End Function
 
@@ -162,7 +173,7 @@ Public Class BacnetIPRemoteDeviceDiscoveryManager
         SyncLock m_ReadQueue
             For Each deviceInfo As BacnetIPRemoteDeviceInfo In devices
                 m_ReadQueue.Add(New KeyValuePair(Of BacnetIPRemoteDeviceInfo, Boolean)(deviceInfo, forceUpdate))
-                RaiseEvent DeviceObjectsReadQueued(Me, New DeviceDiscoveredEventArgs With {.DeviceInfo = deviceInfo})
+                OnOwnerThread(Sub() RaiseEvent DeviceObjectsReadQueued(Me, New DeviceDiscoveredEventArgs With {.DeviceInfo = deviceInfo}))
             Next
             startWorker = m_ReadCancellation Is Nothing
             If startWorker Then
@@ -209,12 +220,12 @@ Public Class BacnetIPRemoteDeviceDiscoveryManager
                     m_Logger.Trace("Reading device objects canceled.")
                 Catch ex As Exception
                     m_Logger.Debug($"Error reading the objects of device {entry.Key.InstanceNumber.Value}.", ex)
-                    RaiseEvent ErrorDetected(Me, New DiscoveryErrorEventArgs With {.Message = $"Error reading the objects of device '{entry.Key.Name.Value}': {ex.Message}"})
+                    OnOwnerThread(Sub() RaiseEvent ErrorDetected(Me, New DiscoveryErrorEventArgs With {.Message = $"Error reading the objects of device '{entry.Key.Name.Value}': {ex.Message}"}))
                 End Try
-                RaiseEvent DeviceObjectsReadFinished(Me, New DeviceDiscoveredEventArgs With {.DeviceInfo = entry.Key})
+                OnOwnerThread(Sub() RaiseEvent DeviceObjectsReadFinished(Me, New DeviceDiscoveredEventArgs With {.DeviceInfo = entry.Key}))
             Loop
         Finally
-            RaiseEvent DevicesObjectsBatchReadFinished(Me, EventArgs.Empty)
+            OnOwnerThread(Sub() RaiseEvent DevicesObjectsBatchReadFinished(Me, EventArgs.Empty))
         End Try
     End Sub
 
@@ -239,6 +250,14 @@ Public Class BacnetIPRemoteDeviceDiscoveryManager
 
 #Region "Jobs"
 
+    Private Sub OnOwnerThread(raise As Action)
+        If m_Owner IsNot Nothing AndAlso m_Owner.InvokeRequired Then
+            m_Owner.BeginInvoke(raise, Nothing)
+        Else
+            raise()
+        End If
+    End Sub
+
     ''' <summary>
     ''' Polls the job once a second, reporting its progress, until it ends; a cancellation stops
     ''' the job on the controller and is passed on.
@@ -247,7 +266,7 @@ Public Class BacnetIPRemoteDeviceDiscoveryManager
         Try
             Dim jobState = GetJobState(jobId)
             While jobState.Running.Value
-                RaiseEvent DiscoveryProcessProgressChanged(Me, New DiscoveryProgressStateChangedEventArgs With {.State = description, .Percentage = jobState.Progress.Value})
+                OnOwnerThread(Sub() RaiseEvent DiscoveryProcessProgressChanged(Me, New DiscoveryProgressStateChangedEventArgs With {.State = description, .Percentage = jobState.Progress.Value}))
                 Tasks.Task.Delay(1000, token).GetAwaiter().GetResult()
                 jobState = GetJobState(jobId)
                 onProgress?.Invoke()
