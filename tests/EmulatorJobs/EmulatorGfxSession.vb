@@ -16,6 +16,12 @@ Public NotInheritable Class EmulatorGfxSession
     Public ReadOnly Port As Integer
     Public ReadOnly Url As String
     Public ReadOnly Dialogs As New List(Of String)
+    ''' <summary>The device's HOME: it keeps its files, and the devices emulated beside it theirs, under its ~/.config.</summary>
+    Public ReadOnly Property Home As String
+        Get
+            Return m_Home.Path
+        End Get
+    End Property
     Public App As GplApplication
     Public Main As Forms.Main
     Private ReadOnly m_Device As Process

@@ -37,9 +37,10 @@ Namespace Configuration.IP
         <Description("Use Current Flags 1")> UseCurrentFlags1
         <Description("Respect Origin Priority And Flags")> RespectOriginPriorityAndFlags
         <Description("Monitor Property")> MonitorProperty
-        <Description("Read")> Read
-        <Description("Write")> Write
-        <Description("Change Of Value")> ChangeOfValue
+        ' A network value that reads or writes a remote object's property (as the remote objects added from a discovery).
+        <Description("Read")> Read = ReadRemoteProperty
+        <Description("Write")> Write = WriteRemoteProperty
+        <Description("Change Of Value")> ChangeOfValue = 17
         <Description("Change Of State")> ChangeOfState
         <Description("Change Of String")> ChangeOfString
         <Description("Change Of Bit String")> ChangeOfBitString

@@ -180,6 +180,8 @@ Namespace Configuration.IP
             ' Each instance gets its own empty collection, so BacnetObjects starts empty rather
             ' than Nothing.
             AddProperty(New GenericProperty(Of ObjectPropertyContainerCollection(Of BacnetIPRemoteDeviceObjectInfo))(Me, "BacnetObjects", New ObjectPropertyContainerCollection(Of BacnetIPRemoteDeviceObjectInfo)()))
+            ' The objects know their device as their owner (the discovered objects are added by it).
+            BacnetObjects.Value.SetOwner(Me)
         End Sub
 
         ''' <summary>

@@ -1,0 +1,41 @@
+Imports Braretix.Gpl.Model.Configuration.IP
+Imports Braretix.Gpl.Model.Platforms
+Imports Braretix.Gpl.UI.UIPlatforms.IP
+Imports Braretix.Network.Data.Bacnet
+Imports Braretix.Shared.Properties
+
+''' <summary>
+''' 039's remote BACnet/IP device discovery against the device emulator (017, model Emulator), with the discovery manager the
+''' resource tree's Discover Remote Objects... creates: the device emulated beside it is found and its objects are read.
+''' </summary>
+Public Class RemoteDeviceDiscoveryTests
+
+    <Fact>
+    Public Sub TheDeviceEmulatedBesideIsFoundWithItsObjects()
+        Using session As New EmulatorGfxSession("BraretixEmulatorDeviceRunner.exe", "-m Emulator -a 127.0.0.1 -p {0}")
+            ' Another device emulated on this host: the Default model, configured with an analog value.
+            Dim values = Path.Combine(session.Home, ".config", "Braretix", "Emulator", "Default", "bacnet", "configuration", "analogValues")
+            Directory.CreateDirectory(values)
+            File.WriteAllText(Path.Combine(values, "av1.xml"), "<AnalogValue><Configuration><ObjectIdentifier>AnalogValue,1</ObjectIdentifier><ObjectName>Supply Temperature</ObjectName><Description>Supply air</Description></Configuration></AnalogValue>")
+            Dim devicePlatform = session.App.DevicePlatform
+            Dim manager = Platform.CreateSurrogateInstance(Of BacnetIPRemoteDeviceDiscoveryManager)(devicePlatform, CObj(devicePlatform.Device), CObj(session.App.MainForm))
+            Dim found As New List(Of BacnetIPRemoteDeviceInfo), finished = False, read = False
+            AddHandler manager.DiscoveryProcessDeviceDiscovered, Sub(sender, e) found.Add(e.DeviceInfo)
+            AddHandler manager.DiscoveryProcessFinished, Sub(sender, e) finished = True
+            AddHandler manager.DevicesObjectsBatchReadFinished, Sub(sender, e) read = True
+
+            manager.StartDevicesDiscovery()
+            Assert.True(EmulatorGfxSession.WaitFor(Function() finished, 30))
+            Dim device = found.Last()
+            Assert.Equal("Default", device.Name.Value)
+            Assert.Equal("127.0.0.1:47808", device.Address.Value)
+            manager.ReadDevicesObjects({device}.ToList(), True)
+            Assert.True(EmulatorGfxSession.WaitFor(Function() read, 30))
+            Dim value = device.BacnetObjects.Value.Single(Function(o) o.ObjectType.Value = ObjectType.AnalogValue)
+            Assert.Equal("Supply Temperature", value.ObjectName.Value)
+            Assert.Same(device, value.NearestOwner(Of BacnetIPRemoteDeviceInfo)()) ' the tree adds the remote device of the object's owner
+            Assert.Empty(session.Dialogs)
+        End Using
+    End Sub
+
+End Class
