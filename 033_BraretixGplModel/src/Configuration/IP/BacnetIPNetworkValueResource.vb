@@ -479,6 +479,8 @@ Public Class BacnetIPNetworkValueResource
         Properties.Add(New GenericProperty(Of BacnetIPNetworkValueOperation)(Me, "Operation"))
         Properties.Add(New GenericProperty(Of Boolean)(Me, "UseAnyDevices"))
         Properties.Add(New GenericProperty(Of BacnetIPObjectReference)(Me, "Target", New BacnetIPObjectReference()))
+        ' The target's properties are owned under the resource (its controller-specific data names them by their path).
+        Target.Value.SetOwner(Target)
         Properties.Add(New GenericProperty(Of String)(Me, "DeviceDisplayName"))
         Properties.Add(New GenericProperty(Of AsnPrimitiveType)(Me, "DataType"))
 
@@ -561,6 +563,8 @@ Public Class BacnetIPNetworkValueResource
     End Function
 
     Protected Overrides Sub OnResourcePropertyChanged(e As ResourcePropertyChangedEventArgs)
+        ' A target set whole (as a project read sets it) is owned under the resource too.
+        If e.RootEvent.Property Is Target AndAlso Target.Value IsNot Nothing Then Target.Value.SetOwner(Target)
         If ShouldHandleChange(e) Then
             Try
                 ManualChange = True
