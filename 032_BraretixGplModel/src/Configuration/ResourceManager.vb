@@ -125,6 +125,9 @@ Namespace Configuration
       MyBase.New(info, context)
       m_Relations = New ResourceRelationshipCollection()
       m_UnsupportedResources = New List(Of ResourceUsageInfo)()
+      ' The relations read as text are set up once the whole project is read.
+      Dim deserializationContext = TryCast(context.Context, Braretix.Shared.Serialization.DeserializationStreamingContext)
+      If deserializationContext IsNot Nothing Then deserializationContext.RegisterDeserializationProcessCompletedCallback(Sub(c) NotifyDeserializationProcessCompleted())
     End Sub
 
     ''' <summary>
