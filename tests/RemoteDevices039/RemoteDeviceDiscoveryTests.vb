@@ -34,6 +34,20 @@ Public Class RemoteDeviceDiscoveryTests
             Dim value = device.BacnetObjects.Value.Single(Function(o) o.ObjectType.Value = ObjectType.AnalogValue)
             Assert.Equal("Supply Temperature", value.ObjectName.Value)
             Assert.Same(device, value.NearestOwner(Of BacnetIPRemoteDeviceInfo)()) ' the tree adds the remote device of the object's owner
+
+            ' Added as the tree's Add adds them (a remote device and the object's network value, related), saved and opened again.
+            Dim resources = session.App.ProjectManager.Project.ResourceManager
+            Dim remoteDevice = CType(resources.CreateNextResource(GetType(BacnetIPRemoteDeviceResource), Nothing), BacnetIPRemoteDeviceResource)
+            remoteDevice.DeviceInstance.Value = device.InstanceNumber.Value
+            Dim point = CType(resources.CreateNextResource(GetType(BacnetIPNetworkValueResource), Nothing), BacnetIPNetworkValueResource)
+            point.Operation.Value = BacnetIPNetworkValueOperation.Read
+            point.Target.Value.ObjectType.Value = value.ObjectType.Value
+            resources.AddRelation(remoteDevice, point, Braretix.Gpl.Model.Configuration.ResourceRelationshipType.Association)
+            Dim saved = Path.Combine(session.Home, "remote.gfx")
+            Assert.True(session.App.ExportProjectToFile(saved, False))
+            Assert.True(session.App.ImportProjectFromFile(saved, False))
+            Dim reopened = BacnetIPRemoteDeviceResourceHelper.GetRemoteDevice(session.App.ProjectManager.Project.ResourceManager, 1)
+            Assert.Equal(ObjectType.AnalogValue, reopened.GetRemoteObjects().Single().Target.Value.ObjectType.Value)
             Assert.Empty(session.Dialogs)
         End Using
     End Sub
