@@ -206,6 +206,9 @@ Public Class ObjectPropertyContainerDataGridView(Of T As IObjectPropertyContaine
             ' Removing a row turns auto-sizing off and leaves it off until the next insert or
             ' filter run restores the saved modes.
             DisableAutosizeColumnsModes()
+            ' The row leaves the selection before the flag blocks SetSelectedRowCore, through which Mono's grid
+            ' deselects a removed row: else the grid keeps the detached row selected and throws when disposed.
+            Rows(e.Index).Selected = False
             m_DisableSelection = True
             Rows.RemoveAt(e.Index)
             RefreshNoDataIndicatorVisibility()

@@ -23,9 +23,19 @@ Public Class RemoteDeviceDiscoveryTests
             AddHandler manager.DiscoveryProcessDeviceDiscovered, Sub(sender, e) found.Add(e.DeviceInfo)
             AddHandler manager.DiscoveryProcessFinished, Sub(sender, e) finished = True
             AddHandler manager.DevicesObjectsBatchReadFinished, Sub(sender, e) read = True
+            Dim tree As New BacnetIPDisplayableRemoteDeviceTreeManager(session.App, manager)
 
             manager.StartDevicesDiscovery()
             Assert.True(EmulatorGfxSession.WaitFor(Function() finished, 30))
+            ' Discovered again while the device's row is selected in the devices grid shown: the tree is cleared and the
+            ' grid disposed (as the form's next display disposes it), and the device is listed again.
+            Dim grid = tree.DisplayableObjects(0).GetDisplayControl().Controls.OfType(Of System.Windows.Forms.DataGridView)().Single()
+            grid.Rows(0).Selected = True
+            finished = False
+            tree.StartDiscovery()
+            grid.Parent.Dispose()
+            Assert.True(EmulatorGfxSession.WaitFor(Function() finished, 30))
+            Assert.Equal("Default", tree.DisplayableObjects(0).DisplayableObjects.Single().DisplayName)
             Dim device = found.Last()
             Assert.Equal("Default", device.Name.Value)
             Assert.Equal("127.0.0.1:47808", device.Address.Value)
