@@ -3,7 +3,8 @@ Imports System.ComponentModel
 Namespace Shapes
   ''' <summary>
   ''' The site a shape provides from within itself, since a shape is not added to a container the
-  ''' way a control is added to a form. It names the shape and is never in design mode.
+  ''' way a control is added to a form. It names the shape, is never in design mode and gives the
+  ''' project's change service.
   ''' </summary>
   Public Class ShapeSite
     Implements ISite
@@ -41,7 +42,14 @@ Namespace Shapes
       End Set
     End Property
 
+    ''' <summary>
+    ''' Supplies the shape's project change service (as a port's site does), so a property set
+    ''' through its descriptor reaches the project's ComponentChanging/ComponentChanged listeners.
+    ''' </summary>
     Public Function GetService(ByVal serviceType As Type) As Object Implements IServiceProvider.GetService
+      If serviceType Is GetType(System.ComponentModel.Design.IComponentChangeService) AndAlso m_Shape.Project IsNot Nothing Then
+        Return m_Shape.Project.ChangeService
+      End If
       Return Nothing
     End Function
 

@@ -185,6 +185,7 @@ Namespace Utils
             If m_SearchResult.Count = 0 Then Return
             If m_CurrentIndex < 0 Then m_CurrentIndex = 0
             Replace(m_SearchResult(m_CurrentIndex), replacement)
+            ShowReplacedValues()
             FindNext()
         End Sub
 
@@ -193,6 +194,16 @@ Namespace Utils
                 If m_CancellationToken.IsCancellationRequested Then Exit For
                 Replace(item, replacement)
             Next
+            ShowReplacedValues()
+        End Sub
+
+        ''' <summary>
+        ''' The Properties pane shows the values it read when its objects were selected (it
+        ''' re-reads them only after an undo or a change marked RefreshProperties.All), so the
+        ''' selection is shown again to read the replaced values.
+        ''' </summary>
+        Private Sub ShowReplacedValues()
+            If m_Application.PropertyEditor IsNot Nothing Then m_Application.PropertyEditor.SelectedObjects = m_Application.PropertyEditor.SelectedObjects
         End Sub
 
         Private Sub Replace(ByVal item As SearchResultItem, ByVal replacement As String)
