@@ -749,6 +749,11 @@ Namespace Infragistics.Win.UltraWinToolbars
         Protected Overrides Sub OnItemRemoved(item As ToolBase)
             If IsView Then Return
             If item.m_Collection Is Me Then item.m_Collection = Nothing
+            ' A tool gone from the manager (Remove, or RemoveAt by index) leaves every menu and toolbar too.
+            Dim root = TryCast(Owner, UltraToolbarsManager)
+            If root IsNot Nothing AndAlso Not Exists(item.Key) Then
+                For Each t In root.AllInstances().Where(Function(i) i.Key = item.Key AndAlso i.m_Collection IsNot Me) : t.m_Collection?.Remove(t) : Next
+            End If
             Dim m = Manager
             If m IsNot Nothing Then m.Invalidate()
         End Sub
