@@ -157,7 +157,7 @@ Namespace Infragistics.Win.UltraWinEditors
             Get
                 Dim i = SelectedItem
                 If i IsNot Nothing Then Return i.DataValue
-                If String.IsNullOrEmpty(Text) Then Return Nothing
+                If String.IsNullOrEmpty(Text) OrElse m_ShowingNullText Then Return Nothing
                 Return Text
             End Get
             Set(value As Object)
@@ -173,7 +173,24 @@ Namespace Infragistics.Win.UltraWinEditors
             End Set
         End Property
 
-        Public Property NullText As String = String.Empty
+        Private m_NullText As String = String.Empty
+        Private m_ShowingNullText As Boolean
+
+        ''' <summary>The text shown while the editor holds no value (no item chosen, no text typed).</summary>
+        Public Property NullText As String
+            Get
+                Return m_NullText
+            End Get
+            Set(value As String)
+                Dim showNull = MyBase.SelectedIndex < 0 AndAlso (m_ShowingNullText OrElse String.IsNullOrEmpty(Text))
+                m_NullText = If(value, String.Empty)
+                If showNull Then
+                    m_ShowingNullText = True
+                    MyBase.Text = m_NullText
+                    m_ShowingNullText = m_NullText <> String.Empty
+                End If
+            End Set
+        End Property
         Public Property SortStyle As ValueListSortStyle
         Public Property DisplayStyle As EmbeddableElementDisplayStyle
         Public Property Appearance As AppearanceBase = New Appearance()
@@ -216,6 +233,8 @@ Namespace Infragistics.Win.UltraWinEditors
         End Sub
 
         Protected Overrides Sub OnTextChanged(e As EventArgs)
+            If m_ShowingNullText AndAlso Text = m_NullText Then MyBase.OnTextChanged(e) : Return
+            m_ShowingNullText = False
             MyBase.OnTextChanged(e)
             If MyBase.SelectedIndex < 0 Then RaiseEvent ValueChanged(Me, EventArgs.Empty)
         End Sub
