@@ -63,11 +63,13 @@ Namespace Serialization.Xml
         End Sub
 
         Protected Overrides Sub ReadFromSerializationInfo(ByVal reader As ObjectReader, ByVal info As SerializationInfo)
-            If TypeOf InternalObject Is ISerializable Then
+            ' Typed ValueType, not Object, so Visual Basic passes the box itself instead of a copy of it.
+            Dim boxed As ValueType = CType(InternalObject, ValueType)
+            If TypeOf boxed Is ISerializable Then
                 Dim ctor As Reflection.ConstructorInfo = Me.Type.GetConstructor(Reflection.BindingFlags.Instance Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.NonPublic, Nothing, {GetType(SerializationInfo), GetType(StreamingContext)}, Nothing)
-                ctor.Invoke(InternalObject, New Object() {info, reader.Context})
+                ctor.Invoke(boxed, New Object() {info, reader.Context})
             Else
-                SerializableObject.DeserializeObject(InternalObject, info)
+                SerializableObject.DeserializeObject(boxed, info)
             End If
         End Sub
 
