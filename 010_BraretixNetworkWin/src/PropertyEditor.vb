@@ -596,8 +596,9 @@ Public MustInherit Class PropertyEditor
         Dim controls As List(Of Control) = New List(Of Control)
         ' Extra controls are owned by ExtraControls, so they are not disposed here. Their errors
         ' are kept, and only the other controls are collected. Errors are cleared first because
-        ' the provider keeps an entry per control.
-        For Each control As Control In controlContainer.Controls
+        ' the provider keeps an entry per control. Mono's provider adds its error icon beside the
+        ' control, in this container, so the loop runs over a copy of the controls.
+        For Each control As Control In controlContainer.Controls.Cast(Of Control).ToList()
             If Not ExtraControls.Contains(control) Then
                 ErrorProvider.SetError(control, String.Empty)
                 controls.Add(control)
