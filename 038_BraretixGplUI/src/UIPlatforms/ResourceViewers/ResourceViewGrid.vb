@@ -316,7 +316,9 @@ Namespace UIPlatforms.ResourceViewers
         End Sub
 
         Private Sub OnResourcePropertyChanged(ByVal sender As Object, ByVal e As Model.PropertyChangedEventArgs)
-            If InvokeRequired Then
+            ' A viewer never shown has no window to invoke on (Mono's InvokeRequired does not look at
+            ' the handle as Windows Forms does): it is updated where the change happens.
+            If InvokeRequired AndAlso IsHandleCreated Then
                 BeginInvoke(New Action(Sub() InternalResourcePropertyChanged(CType(sender, ResourceUsageInfo), e)))
             Else
                 InternalResourcePropertyChanged(CType(sender, ResourceUsageInfo), e)
