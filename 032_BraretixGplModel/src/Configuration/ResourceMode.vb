@@ -157,12 +157,13 @@ Public Enum ResourceMode
 
     ''' <summary>
     ''' Modes the IP resources name. No file settles their values: each takes its own multiple of
-    ''' 2 ^ 11, so none sets a bit of the modes above.
+    ''' 2 ^ 11, so none sets a bit of the modes above. The Modbus RS-485 network's and device's modes
+    ''' (FileSystemClient, AllModes) let them stay in the project unused, as the user adds them in the tree.
     ''' </summary>
     Advanced                        = 1 * 2 ^ 11 Or InactiveAllowed
     AlarmingClient                  = 2 * 2 ^ 11
     All                             = 3 * 2 ^ 11 Or InactiveAllowed
-    AllModes                        = 4 * 2 ^ 11
+    AllModes                        = 4 * 2 ^ 11 Or InactiveAllowed
     AllowDeletion                   = 5 * 2 ^ 11
     Application                     = 6 * 2 ^ 11
     BACnetIP                        = 7 * 2 ^ 11
@@ -177,7 +178,7 @@ Public Enum ResourceMode
     Edition                         = 16 * 2 ^ 11
     Enabled                         = 17 * 2 ^ 11
     Exclusive                       = 18 * 2 ^ 11
-    FileSystemClient                = 19 * 2 ^ 11
+    FileSystemClient                = 19 * 2 ^ 11 Or InactiveAllowed
     Finalizable                     = 20 * 2 ^ 11
     GreenLine                       = 21 * 2 ^ 11
     IP                              = 22 * 2 ^ 11
