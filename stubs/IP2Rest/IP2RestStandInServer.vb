@@ -2,7 +2,7 @@
 ' what GFX asks when it connects (019 ObjectServerCreator, 009's REST v2 services, 034's IP2Platform and RestGfxService):
 ' the API versions (open to all), then, with the controller's HTTP basic credentials only (401 otherwise), the v1 sign-in
 ' (info), the v2 platform service (whole, by $select, or one field), the installed packages (none) and the GFX service's
-' files read from the files folder; every other request goes to the controller's resources (IP2StandInDevice.Execute).
+' files read from and written to the files folder; every other request goes to the controller's resources (IP2StandInDevice.Execute).
 Imports System.Net
 Imports Newtonsoft.Json.Linq
 
@@ -61,6 +61,8 @@ Public Class IP2RestStandInServer
 
         Dim platform As JObject = m_Device.GetPlatform()
         Select Case True
+            Case request.HttpMethod = "POST" AndAlso path.StartsWith("v2/services/gfx/files/")
+                WriteFile(request, IO.Path.Combine(m_Device.FilesFolder, path.Substring("v2/services/gfx/files/".Length).TrimStart("/"c).Replace("//", "/")))
             Case request.HttpMethod <> "GET"
                 Answer(request, response, path)
             Case path = "v1/info"
@@ -78,7 +80,7 @@ Public Class IP2RestStandInServer
             Case path = "v2/services/packages"
                 WriteJson(response, New JObject(New JProperty("packages", New JObject())))
             Case path.StartsWith("v2/services/gfx/files/")
-                Dim file As String = IO.Path.Combine(m_Device.FilesFolder, path.Substring("v2/services/gfx/files/".Length).Replace("//", "/"))
+                Dim file As String = IO.Path.Combine(m_Device.FilesFolder, path.Substring("v2/services/gfx/files/".Length).TrimStart("/"c).Replace("//", "/"))
                 If IO.File.Exists(file) Then
                     Dim data As Byte() = IO.File.ReadAllBytes(file)
                     response.ContentType = "application/octet-stream"
@@ -89,6 +91,20 @@ Public Class IP2RestStandInServer
             Case Else
                 Answer(request, response, path)
         End Select
+    End Sub
+
+    ''' <summary>A file GFX uploads (multipart form, one part): its bytes are written to the file, folders made as needed.</summary>
+    Private Shared Sub WriteFile(request As HttpListenerRequest, file As String)
+        Dim latin1 As Text.Encoding = Text.Encoding.GetEncoding(28591) ' one char a byte
+        Dim body As String
+        Using reader As New IO.StreamReader(request.InputStream, latin1)
+            body = reader.ReadToEnd()
+        End Using
+        Dim boundary As String = "--" & request.ContentType.Substring(request.ContentType.IndexOf("boundary=") + "boundary=".Length).Trim(""""c)
+        Dim start As Integer = body.IndexOf(vbCrLf & vbCrLf, body.IndexOf(boundary)) + 4
+        Dim data As Byte() = latin1.GetBytes(body.Substring(start, body.IndexOf(vbCrLf & boundary, start) - start))
+        IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(file))
+        IO.File.WriteAllBytes(file, data)
     End Sub
 
     ''' <summary>A request on the controller's resources: its JSON body in, the status and JSON answer out.</summary>
