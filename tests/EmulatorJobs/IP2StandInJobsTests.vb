@@ -4,7 +4,7 @@ Imports Braretix.Gpl.Model.Shapes.Blocks
 
 ''' <summary>
 ''' GFX's IP2 jobs against the IP2 controller stand-in (stubs/IP2Rest): a program is sent, and a change made on the
-''' controller is found by GFX's change detection (034).
+''' controller is found by GFX's change detection (034), and the project saved to the controller is read back from it.
 ''' </summary>
 Public Class IP2StandInJobsTests
 
@@ -42,6 +42,17 @@ Public Class IP2StandInJobsTests
             Assert.Null(changed.Error)
             Dim detail = Assert.Single(Assert.Single(changed.Results, Function(r) r.Change IsNot Nothing).Change.Details)
             Assert.Equal({"Analog Value 1", "Renamed on the controller"}, {detail.ProjectValue, detail.DeviceValue})
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub TheProjectSavedToTheControllerIsReadBackFromIt()
+        Using files As New TempFolder(), session As New EmulatorGfxSession(Path.Combine("..", "..", "..", "stubs", "IP2Rest", "bin", "Debug", "IP2Rest.exe"), "--port {0} --files """ & files.Path & """")
+            session.App.ProjectManager.Project.Documents.OfType(Of DrawingDocument)().First().Name = "Saved on the controller"
+            Assert.True(session.App.SaveProject(), String.Join(Environment.NewLine, session.Dialogs)) ' File > Save > Save Project
+            Assert.Empty(session.Dialogs)
+            Dim readBack = session.App.DevicePlatform.GetProjectFromServer()
+            Assert.Equal("Saved on the controller", readBack.Documents.OfType(Of DrawingDocument)().First().Name)
         End Using
     End Sub
 
