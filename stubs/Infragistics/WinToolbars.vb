@@ -1481,6 +1481,18 @@ Namespace Infragistics.Win.UltraWinToolbars
             Return Nothing
         End Function
 
+        ''' <summary>Whether the image draws nothing (every pixel transparent): a tool with such an image shows its caption.</summary>
+        Private Shared Function IsBlank(image As Image) As Boolean
+            Dim bmp = TryCast(image, Bitmap)
+            If bmp Is Nothing Then Return False
+            For y = 0 To bmp.Height - 1
+                For x = 0 To bmp.Width - 1
+                    If bmp.GetPixel(x, y).A <> 0 Then Return False
+                Next
+            Next
+            Return True
+        End Function
+
         Private Function CreateItem(tool As ToolBase, root As ToolBase, onToolbar As Boolean) As ToolStripItem
             Dim sp = root.SharedProps
             Dim text = If(tool.InstanceProps.Caption, sp.Caption)
@@ -1512,7 +1524,7 @@ Namespace Infragistics.Win.UltraWinToolbars
                 item = mi
             End If
             item.Image = ToolImage(tool, root)
-            If onToolbar AndAlso item.Image IsNot Nothing AndAlso sp.DisplayStyle <> ToolDisplayStyle.ImageAndText AndAlso sp.DisplayStyle <> ToolDisplayStyle.TextOnlyAlways Then item.DisplayStyle = ToolStripItemDisplayStyle.Image
+            If onToolbar AndAlso item.Image IsNot Nothing AndAlso Not IsBlank(item.Image) AndAlso sp.DisplayStyle <> ToolDisplayStyle.ImageAndText AndAlso sp.DisplayStyle <> ToolDisplayStyle.TextOnlyAlways Then item.DisplayStyle = ToolStripItemDisplayStyle.Image
             If sp.DisplayStyle = ToolDisplayStyle.TextOnlyAlways Then item.DisplayStyle = ToolStripItemDisplayStyle.Text
             item.Enabled = sp.Enabled AndAlso Not TypeOf root Is LabelTool OrElse (TypeOf root Is LabelTool AndAlso onToolbar)
             item.Visible = sp.Visible AndAlso tool.InstanceProps.Visible <> DefaultableBoolean.False
