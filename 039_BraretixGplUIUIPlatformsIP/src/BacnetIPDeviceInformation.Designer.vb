@@ -87,7 +87,6 @@ Partial Class BacnetIPDeviceInformation
         '
         'Panel1
         '
-        Me.Panel1.AutoSize = True
         Me.Panel1.Controls.Add(Me.btnOK)
         Me.Panel1.Dock = System.Windows.Forms.DockStyle.Bottom
         Me.Panel1.Location = New System.Drawing.Point(0, 439)

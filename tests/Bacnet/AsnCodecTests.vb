@@ -53,6 +53,17 @@ Public Class AsnCodecTests
     End Sub
 
     <Fact>
+    Public Sub APriorityArraysEmptySlotsEncodeAsNull()
+        Dim slots As New PriorityArray()
+        For slot = 1 To 16
+            slots.Priorities.Add(New PriorityValue())
+        Next
+        slots.Priorities(7).Real = 42.0F
+        Dim expected = Enumerable.Repeat(CByte(0), 7).Concat(New Byte() {&H44, &H42, &H28, 0, 0}).Concat(Enumerable.Repeat(CByte(0), 8))
+        Assert.Equal(expected.ToArray(), AsnEncoder.Encode(slots))
+    End Sub
+
+    <Fact>
     Public Sub WeeklyScheduleIsSevenTaggedDays()
         Dim week As New WeekSchedule()
         For i As Integer = 0 To 6

@@ -88,13 +88,16 @@ Public Class EmulatorJobsTests
                                       For Each name In {"txtModelName", "txtVersion"}
                                           shown(name) = form.Controls.Find(name, True).Single().Text
                                       Next
-                                      form.Close()
+                                      Dim ok = DirectCast(form.Controls.Find("btnOK", True).Single(), System.Windows.Forms.Button)
+                                      shown("OK") = (ok.Parent.ClientRectangle.Contains(ok.Bounds) AndAlso form.ClientRectangle.Contains(ok.Parent.Bounds)).ToString()
+                                      ok.PerformClick()
                                   End Sub
             poll.Start()
             session.App.DisplayDeviceInformation() ' Tools › Device Information
             poll.Dispose()
             Assert.Equal("Emulator (Emulator)", shown("txtModelName"))
             Assert.Equal("2.0", shown("txtVersion"))
+            Assert.Equal("True", shown("OK")) ' the OK button is in the dialog's sight
         End Using
     End Sub
 

@@ -194,7 +194,8 @@ Namespace Asn
                 End If
             Next
 
-            ' A choice with no member set cannot be encoded.
+            ' A choice with no member set is its Null member, when it has one (a relinquished priority slot).
+            If chosenMember Is Nothing Then chosenMember = typeInfo.Members.FirstOrDefault(Function(m) m.PrimitiveDataType = AsnPrimitiveType.Null)
             If chosenMember Is Nothing Then
                 Throw New Exception("Choice element only has null values.")
             End If

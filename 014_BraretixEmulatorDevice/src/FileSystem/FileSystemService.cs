@@ -330,9 +330,9 @@ namespace Braretix.Emulator.Device.FileSystem
         /// </summary>
         /// <param name="path">The path</param>
         /// <returns>The content at this location</returns>
-        public FileSystemObject GetTree(string path)
+        public FileSystemObject GetTree(string path, int depth)
         {
-            return FileSystemObject.Create(CombineWithRoot(path ?? string.Empty));
+            return FileSystemObject.Create(CombineWithRoot(path ?? string.Empty), path ?? string.Empty, depth);
         }
 
         /// <summary>

@@ -14,7 +14,7 @@ namespace Braretix.Emulator.Device.Model.FileSystem
         protected FileSystemInfo FileSystemInfo { get; private set; }
 
         /// <inheritdoc />
-        public override string Href => (Parent != null ? Parent.Href : Helper.BaseApiRoute + "/files") + "/" + Name;
+        public override string Href => Parent != null ? Parent.Href + "/" + Name : base.Href;
         
         /// <summary>
         /// Get the parent of this file system object
@@ -47,14 +47,23 @@ namespace Braretix.Emulator.Device.Model.FileSystem
         /// Creates a new file system object given a path
         /// </summary>
         /// <param name="path">Path of the <see cref="FileInfo"/> or <see cref="DirectoryInfo"/></param>
+        /// <param name="relativePath">The path under the files route, which the root's Href names</param>
+        /// <param name="depth">How many levels of a folder's contents are listed</param>
         /// <returns>A <see cref="FileSystemObject"/> object</returns>
-        public static FileSystemObject Create(string path)
+        public static FileSystemObject Create(string path, string relativePath, int depth)
+        {
+            var root = CreateRoot(path, depth);
+            root.Href = (Helper.BaseApiRoute + "/files/" + relativePath).TrimEnd('/');
+            return root;
+        }
+
+        private static FileSystemObject CreateRoot(string path, int depth)
         {
             // Folders are checked before files. Any path that is neither throws
             // DirectoryNotFoundException, even when a file was meant.
             if (Directory.Exists(path))
             {
-                return new FolderObject(path, null);
+                return new FolderObject(path, null, depth);
             }
 
             if (File.Exists(path))

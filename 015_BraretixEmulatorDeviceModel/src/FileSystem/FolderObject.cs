@@ -41,31 +41,31 @@ namespace Braretix.Emulator.Device.Model.FileSystem
         /// </summary>
         /// <param name="path">Path of the directory information to transform into an object tree</param>
         /// <param name="parent">The object that contains this folder</param>
-        public FolderObject(string path, FileSystemObject parent) : base(new DirectoryInfo(path), parent)
+        /// <param name="depth">How many levels of its contents are listed</param>
+        public FolderObject(string path, FileSystemObject parent, int depth) : base(new DirectoryInfo(path), parent)
         {
-            LoadChildren();
+            LoadChildren(depth);
         }
 
         /// <summary>
         /// Load children in this folder object.
         /// Children are files and directories which are contained in this directory.
         /// </summary>
-        private void LoadChildren()
+        private void LoadChildren(int depth)
         {
             // The empty lists are set first, so a child folder that returns early still has valid,
             // countable lists.
             Folders = new ListOfFolderObject { Items = new System.Collections.Generic.List<FolderObject>() };
             Files = new ListOfFileObject { Items = new System.Collections.Generic.List<FileObject>() };
 
-            // Only the root folder enumerates its contents. Child folders report zero children, so
-            // the tree is exactly one level deep.
-            if (Parent != null)
+            // A folder below the depth asked for reports zero children.
+            if (depth < 1)
                 return;
 
             var dir = FileSystemInfo as DirectoryInfo;
-            // Each child is created with this folder as parent, which both stops recursion and
-            // builds the child Href. File system errors from enumeration propagate to the caller.
-            Folders.Items = dir.GetDirectories().Select(f => new FolderObject(f.FullName, this)).ToList();
+            // Each child is created with this folder as parent, which builds the child Href, and one
+            // level less to list. File system errors from enumeration propagate to the caller.
+            Folders.Items = dir.GetDirectories().Select(f => new FolderObject(f.FullName, this, depth - 1)).ToList();
             Files.Items = dir.GetFiles().Select(f => new FileObject(f.FullName, this)).ToList();
         }
 

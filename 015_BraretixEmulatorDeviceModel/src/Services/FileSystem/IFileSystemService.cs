@@ -82,7 +82,8 @@ namespace Braretix.Emulator.Device.Model.Services.FileSystem
         /// Generates a tree of the FileInfo or DirectoryInfo at a specified path
         /// </summary>
         /// <param name="path">Path of the file / directory</param>
+        /// <param name="depth">How many levels of a folder's contents are listed</param>
         /// <returns>A <see cref="FileObject"/> or <see cref="FolderObject"/> depending of the path</returns>
-        FileSystemObject GetTree(string path);
+        FileSystemObject GetTree(string path, int depth);
     }
 }

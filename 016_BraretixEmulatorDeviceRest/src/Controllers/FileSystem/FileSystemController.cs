@@ -168,7 +168,7 @@ namespace Braretix.Emulator.Device.Rest.Controllers.FileSystem
                     return await ReadFile(path);
                 }
 
-                FileSystemObject obj = FileService.GetTree(path);
+                FileSystemObject obj = FileService.GetTree(path, depth);
                 if (obj is FolderObject)
                 {
                     return GetFormattedResult(obj as FolderObject, encode);

@@ -11,6 +11,7 @@ using Braretix.Emulator.Device.Model.Services.Bacnet;
 using Braretix.Network.Data.Bacnet;
 using Braretix.Shared.Properties;
 using System;
+using System.Linq;
 using System.Xml.Linq;
 
 namespace Braretix.Emulator.Device.Configuration.IP.Trending
@@ -222,7 +223,14 @@ namespace Braretix.Emulator.Device.Configuration.IP.Trending
                 // Ensures a database row exists for the target so trend records have an entity to
                 // attach to.
                 TargetResourceEntity = db.CreatesIfNotExists(oid);
+                UpdateRecordCount(db);
             }
+        }
+
+        /// <summary> The record count is the number of records the database holds for the target </summary>
+        private void UpdateRecordCount(DeviceEmulatorContext db)
+        {
+            StandardObject.RecordCount = (uint)db.TrendLogRecords.Count(r => r.BacnetObjectIdentifier.Id == TargetResourceEntity.Id);
         }
 
         private void OnTimerCallback(object sender, EventArgs e)
@@ -276,6 +284,7 @@ namespace Braretix.Emulator.Device.Configuration.IP.Trending
                 // The context enforces BufferSize and StopWhenFull when adding, either dropping
                 // the new record or making room once the buffer is full.
                 ctx.AddNewTrendLog(record, TargetResourceEntity, (int)StandardObject.BufferSize, StandardObject.StopWhenFull);
+                UpdateRecordCount(ctx);
             }
             // The check avoids serializing the record to JSON when trace output would be
             // discarded.
