@@ -30,6 +30,9 @@ Public Class SendToDeviceTests
                 app.ConnectToDevice(server.Networks("BACnet").DeviceFolders("Floor 1").Devices("Controller1"), False, False, False)
                 Application.DoEvents()
                 Dim platform = app.PlatForm
+                ' Enumerated with no enum of its own (a schedule's Type after its TypeCode is set so) defaults to an Occupancy value
+                Dim convert = GetType(Braretix.Scheduler.SchedulerApplication).Assembly.GetType("Braretix.Scheduler.Tool.Convert")
+                Assert.Equal("Occupancy", convert.GetMethod("GetDefaultValueByType").Invoke(Nothing, New Object() {ScheduleType.Enumerated, GetType(System.Enum)}).GetType().Name)
 
                 app.ScheduleManager.ScheduleEffectiveDateRangeManager.CalendarEntryManager.DateTimeDateRangeStart.SetDate(New Date(2026, 12, 1))
                 platform.DataManager.Calendars(0).CalendarEntries.Add(New BacnetCalendarEntry(New BacnetDateInfo(New Date(2026, 12, 30))))

@@ -525,6 +525,8 @@ Friend NotInheritable Class Convert
             Case ScheduleType.Enumerated, ScheduleType.Boolean
                 ' Without an enum type, the type from GetSystemType is used.
                 If typeValue Is Nothing OrElse Not typeValue.IsEnum Then typeValue = GetSystemType(index)
+                ' Enumerated names no enum of its own (System.Enum): Occupancy, as a schedule made Enumerated without one gets.
+                If Not typeValue.IsEnum Then typeValue = [Enum].Item("Occupancy")
                 ' This returns the first member from System.Enum.GetValues, which sorts by
                 ' unsigned underlying value. An enum with no members gives Nothing.
                 For Each item In System.Enum.GetValues(typeValue)
