@@ -6,7 +6,9 @@
 ' ReadPropertyMultiple, AtomicReadFile and AtomicWriteFile (stream access) on the station's devices, whose program
 ' objects carry out the program changes written to them, and ConfirmedPrivateTransfer from the device's private services;
 ' the LON field bus services GetDeviceState (the device's state), GetDeviceTemplate (its DeviceTemplate element), ReadFtp
-' (its DeviceFile elements by file index) and WriteFtp (kept in those elements while the stand-in runs).
+' (its DeviceFile elements by file index) and WriteFtp (kept in those elements while the stand-in runs), configuration
+' property reads and writes (its CpValues element, by offset), network variable management data (its template's NV
+' attributes) and network variable reads and writes (an NV's value).
 ' A field bus request before login, or a write from a user who may not write, gets the device's BACnet error. Other
 ' field bus services are answered ServiceNotImplemented.
 Imports System.Net
@@ -37,6 +39,8 @@ Public Class BcpStandInServer
     Private Const LonGetDeviceTemplateService As Integer = 20
     Private Const LonReadFtpService As Integer = 6
     Private Const LonWriteFtpService As Integer = 7
+    Private Const LonReadCpService As Integer = 0
+    Private Const LonWriteCpService As Integer = 1
 
     Private ReadOnly m_Station As BcpStation
     Private ReadOnly m_Listener As TcpListener
@@ -147,6 +151,11 @@ Public Class BcpStandInServer
             If lonService = LonReadFtpService Then Return AnswerLonReadFtp(Decode(Of Lon.ReadFtpRequest)(lonMembers))
             If lonService = LonWriteFtpService Then Return AnswerLonWriteFtp(Decode(Of Lon.WriteFtpRequest)(lonMembers))
             If lonService = LonGetDeviceTemplateService Then Return AnswerLonDeviceTemplate(Decode(Of Lon.GetDeviceTemplateRequest)(lonMembers))
+            If lonService = LonReadCpService Then Return AnswerLonReadCp(Decode(Of Lon.ReadConfigurationPropertyRequest)(lonMembers))
+            If lonService = LonWriteCpService Then Return AnswerLonWriteCp(Decode(Of Lon.WriteConfigurationPropertyRequest)(lonMembers))
+            If lonService = Lon.FieldBusServiceCode.GetNetworkVariableManagement Then Return AnswerLonNvManagement(Decode(Of Lon.GetNetworkVariableManagementRequest)(lonMembers))
+            If lonService = Lon.FieldBusServiceCode.ReadNetworkVariable Then Return AnswerLonReadNv(Decode(Of Lon.ReadNetworkVariableRequest)(lonMembers))
+            If lonService = Lon.FieldBusServiceCode.WriteNetworkVariable Then Return AnswerLonWriteNv(Decode(Of Lon.WriteNetworkVariableRequest)(lonMembers))
         End If
 
         Dim response As Object
@@ -208,6 +217,90 @@ Public Class BcpStandInServer
         file.SetAttributeValue("value", BitConverter.ToString(data).Replace("-", ""))
         Return LonAnswer(PduType.Response, LonWriteFtpService, New Lon.FieldBusSuccessResponse With {
             .NetworkInterfaceName = request.NetworkInterfaceName, .DeviceHandle = request.DeviceHandle, .DeviceSubnetId = request.DeviceSubnetId, .DeviceNodeId = request.DeviceNodeId})
+    End Function
+
+    ''' <summary>
+    ''' A LON device's configuration property values: Length bytes from each Offset of its configuration value memory
+    ''' (the CpValues element of its station file entry, hex; bytes past its end read 0), where its template's CPs sit.
+    ''' </summary>
+    Private Function AnswerLonReadCp(request As Lon.ReadConfigurationPropertyRequest) As Byte()
+        Dim device As XElement = m_Station.FindNode(request.DeviceHandle)
+        If device Is Nothing OrElse device.Name <> "Dev" Then Return LonAnswer(PduType.Error, LonReadCpService, New Lon.FieldBusErrorResponse With {.ResponseCode = Lon.FieldBusResponseCode.Failed})
+        Dim memory As Byte() = FromHex(If(CStr(device.Element("CpValues")?.Attribute("value")), ""))
+        Dim values As New List(Of Byte())
+        For i As Integer = 0 To request.Offset.Count - 1
+            Dim value(request.Length(i) - 1) As Byte
+            If request.Offset(i) < memory.Length Then Array.Copy(memory, request.Offset(i), value, 0, Math.Min(value.Length, memory.Length - request.Offset(i)))
+            values.Add(value)
+        Next
+        Return LonAnswer(PduType.Response, LonReadCpService, New Lon.ReadConfigurationPropertySuccessResponse With {
+            .NetworkInterfaceName = request.NetworkInterfaceName, .DeviceHandle = request.DeviceHandle, .DeviceSubnetId = request.DeviceSubnetId,
+            .DeviceNodeId = request.DeviceNodeId, .Value = values.ToArray(), .ValueResponseCode = values.Select(Function(v) Lon.FieldBusResponseCode.OK).ToArray()})
+    End Function
+
+    ''' <summary>A write of configuration property values: each Value kept from its Offset in the device's CpValues element (made if missing).</summary>
+    Private Function AnswerLonWriteCp(request As Lon.WriteConfigurationPropertyRequest) As Byte()
+        Dim device As XElement = m_Station.FindNode(request.DeviceHandle)
+        If device Is Nothing OrElse device.Name <> "Dev" Then Return LonAnswer(PduType.Error, LonWriteCpService, New Lon.FieldBusErrorResponse With {.ResponseCode = Lon.FieldBusResponseCode.Failed})
+        If device.Element("CpValues") Is Nothing Then device.Add(New XElement("CpValues", New XAttribute("value", "")))
+        Dim memory As Byte() = FromHex(CStr(device.Element("CpValues").Attribute("value")))
+        For i As Integer = 0 To request.Offset.Count - 1
+            If memory.Length < request.Offset(i) + request.Value(i).Length Then Array.Resize(memory, request.Offset(i) + request.Value(i).Length)
+            Array.Copy(request.Value(i), 0, memory, request.Offset(i), request.Value(i).Length)
+        Next
+        device.Element("CpValues").SetAttributeValue("value", BitConverter.ToString(memory).Replace("-", ""))
+        Return LonAnswer(PduType.Response, LonWriteCpService, New Lon.WriteConfigurationPropertySuccessResponse With {
+            .NetworkInterfaceName = request.NetworkInterfaceName, .DeviceHandle = request.DeviceHandle, .DeviceSubnetId = request.DeviceSubnetId,
+            .DeviceNodeId = request.DeviceNodeId, .ValueResponseCode = request.Offset.Select(Function(o) Lon.FieldBusResponseCode.OK).ToArray()})
+    End Function
+
+    ''' <summary>The network variables of a LON device's template by index (NV elements), or Nothing for a device or index it lacks.</summary>
+    Private Function FindLonNvs(request As Lon.FieldBusConfirmedRequest, indexes As List(Of Integer)) As List(Of XElement)
+        Dim device As XElement = m_Station.FindNode(request.DeviceHandle)
+        If device Is Nothing OrElse device.Name <> "Dev" Then Return Nothing
+        Dim nvs As List(Of XElement) = indexes.Select(Function(index) device.Descendants("NV").FirstOrDefault(Function(nv) CInt(nv.Attribute("index")) = index)).ToList()
+        Return If(nvs.Contains(Nothing), Nothing, nvs)
+    End Function
+
+    ''' <summary>
+    ''' A LON device's network variable management data: the type of each variable asked (its NV's typeIndex; scope, default 0;
+    ''' typeProgramId, default the standard set's) and its selector (selector, default 0x3FFF minus its index).
+    ''' </summary>
+    Private Function AnswerLonNvManagement(request As Lon.GetNetworkVariableManagementRequest) As Byte()
+        Dim service As Integer = Lon.FieldBusServiceCode.GetNetworkVariableManagement
+        Dim nvs As List(Of XElement) = FindLonNvs(request, request.NetworkVariableIndex)
+        If nvs Is Nothing OrElse nvs.Any(Function(nv) nv.Attribute("typeIndex") Is Nothing) Then Return LonAnswer(PduType.Error, service, New Lon.FieldBusErrorResponse With {.ResponseCode = Lon.FieldBusResponseCode.Failed})
+        Return LonAnswer(PduType.Response, service, New Lon.GetNetworkVariableManagementSuccessResponse With {
+            .NetworkInterfaceName = request.NetworkInterfaceName, .DeviceHandle = request.DeviceHandle, .DeviceSubnetId = request.DeviceSubnetId, .DeviceNodeId = request.DeviceNodeId,
+            .TypeIndex = nvs.Select(Function(nv) CInt(nv.Attribute("typeIndex"))).ToArray(),
+            .TypeScope = nvs.Select(Function(nv) If(CType(nv.Attribute("scope"), Integer?), 0)).ToArray(),
+            .ProgramId = nvs.Select(Function(nv) If(CStr(nv.Attribute("typeProgramId")), "0000000000000000")).ToArray(),
+            .Selector = nvs.Select(Function(nv) If(CType(nv.Attribute("selector"), Integer?), &H3FFF - CInt(nv.Attribute("index")))).ToArray(),
+            .ValueResponseCode = nvs.Select(Function(nv) Lon.FieldBusResponseCode.OK).ToArray()})
+    End Function
+
+    ''' <summary>A LON device's network variable values: each NV's value (hex; zeros of its length when it has none).</summary>
+    Private Function AnswerLonReadNv(request As Lon.ReadNetworkVariableRequest) As Byte()
+        Dim service As Integer = Lon.FieldBusServiceCode.ReadNetworkVariable
+        Dim nvs As List(Of XElement) = FindLonNvs(request, request.NetworkVariableIndex)
+        If nvs Is Nothing Then Return LonAnswer(PduType.Error, service, New Lon.FieldBusErrorResponse With {.ResponseCode = Lon.FieldBusResponseCode.Failed})
+        Return LonAnswer(PduType.Response, service, New Lon.ReadNetworkVariableSuccessResponse With {
+            .NetworkInterfaceName = request.NetworkInterfaceName, .DeviceHandle = request.DeviceHandle, .DeviceSubnetId = request.DeviceSubnetId, .DeviceNodeId = request.DeviceNodeId,
+            .Value = nvs.Select(Function(nv) If(nv.Attribute("value") Is Nothing, New Byte(CInt(nv.Attribute("length")) - 1) {}, FromHex(CStr(nv.Attribute("value"))))).ToArray(),
+            .ValueResponseCode = nvs.Select(Function(nv) Lon.FieldBusResponseCode.OK).ToArray()})
+    End Function
+
+    ''' <summary>A write of LON network variable values: kept in each NV's value while the stand-in runs.</summary>
+    Private Function AnswerLonWriteNv(request As Lon.WriteNetworkVariableRequest) As Byte()
+        Dim service As Integer = Lon.FieldBusServiceCode.WriteNetworkVariable
+        Dim nvs As List(Of XElement) = FindLonNvs(request, request.NetworkVariableIndex)
+        If nvs Is Nothing Then Return LonAnswer(PduType.Error, service, New Lon.FieldBusErrorResponse With {.ResponseCode = Lon.FieldBusResponseCode.Failed})
+        For i As Integer = 0 To nvs.Count - 1
+            nvs(i).SetAttributeValue("value", BitConverter.ToString(request.Value(i)).Replace("-", ""))
+        Next
+        Return LonAnswer(PduType.Response, service, New Lon.WriteNetworkVariableSuccessResponse With {
+            .NetworkInterfaceName = request.NetworkInterfaceName, .DeviceHandle = request.DeviceHandle, .DeviceSubnetId = request.DeviceSubnetId, .DeviceNodeId = request.DeviceNodeId,
+            .ValueResponseCode = nvs.Select(Function(nv) Lon.FieldBusResponseCode.OK).ToArray()})
     End Function
 
     ''' <summary>Payload of a LON field bus response: service class, 1, PDU type, service, response code, then the encoded object.</summary>

@@ -11,7 +11,8 @@
 '           <LonMarkObject name="Node" programmaticName="NodeObject" index="0" typeIndex="0">
 '             <Nv name="nviRequest" programmaticName="nviRequest" index="0" direction="0" selector="16383"
 '                 snvtId="92" length="2" changeable="0" format="#0000000000000000[0].SNVT_switch" value="0000"/>
-'             <Cp name="nciLocation" typeIndex="17" scope="0" length="31" dimension="1" value=""/>
+'             <Cp name="nciLocation" typeIndex="17" scope="0" length="31" dimension="1" format="SCPTlocation" value=""/>
+'                                                   (an Nv holds its own Cp elements the same way)
 '           </LonMarkObject>
 '           <Nv .../>  <MessageTag name="msg_out"/>  <File index="1" value="0102"/>
 '         </Device>
@@ -107,7 +108,7 @@ Namespace Echelon.LNS.Interop
                     target.NetworkVariables.Append(nv)
                 Next
                 For Each cp As XElement In lmoElement.Elements("Cp")
-                    lmo.ConfigProperties.Append(New LcaConfigProperty With {.Name = Text(cp, "name"), .TypeIndex = Number(cp, "typeIndex"), .Mode = Number(cp, "scope"), .ByteLength = Number(cp, "length"), .Dimension = Number(cp, "dimension", 1), .Value = Bytes(cp)})
+                    lmo.ConfigProperties.Append(LoadCp(cp))
                 Next
                 target.LonMarkObjects.Append(lmo)
             Next
@@ -116,11 +117,16 @@ Namespace Echelon.LNS.Interop
             Next
         End Sub
 
+        ''' <summary>A configuration property; its format is the short name of its type (or of the variable's type it takes).</summary>
+        Private Shared Function LoadCp(cp As XElement) As LcaConfigProperty
+            Return New LcaConfigProperty With {.Name = Text(cp, "name"), .TypeIndex = Number(cp, "typeIndex"), .Mode = Number(cp, "scope"), .ByteLength = Number(cp, "length"), .Dimension = Number(cp, "dimension", 1), .FormatName = Text(cp, "format"), .Value = Bytes(cp)}
+        End Function
+
         Private Shared Function LoadNv(element As XElement, objectNumber As Integer, memberIndex As Integer) As LcaNetworkVariable
             Dim value As Byte() = Bytes(element)
             Dim length As Integer = Number(element, "length", value.Length)
             If value.Length < length Then ReDim Preserve value(length - 1)
-            Return New LcaNetworkVariable With {
+            Dim nv As New LcaNetworkVariable With {
                 .Name = Text(element, "name"),
                 .ProgrammaticName = If(element.Attribute("programmaticName") Is Nothing, Text(element, "name"), Text(element, "programmaticName")),
                 .Index = Number(element, "index"),
@@ -134,6 +140,10 @@ Namespace Echelon.LNS.Interop
                 .LonMarkObjectNumber = objectNumber,
                 .LonMarkMemberIndex = memberIndex,
                 .Value = value}
+            For Each cp As XElement In element.Elements("Cp")
+                nv.ConfigProperties.Append(LoadCp(cp))
+            Next
+            Return nv
         End Function
 
         ''' <summary>Writes a device's file to its File element in the database file it was loaded from.</summary>

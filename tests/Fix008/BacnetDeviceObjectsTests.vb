@@ -60,6 +60,15 @@ Public Class BacnetDeviceObjectsTests
         Assert.Equal(23.5F, back)
     End Sub
 
+    ''' <summary>GFX's and the Scheduler's busy check after a configuration write (032): Controller1 answers it, not busy, so the wait ends at once.</summary>
+    <Fact>
+    Public Sub ControllerOneAnswersTheBusyCheck()
+        Dim controller = m_Server.Networks("BACnet").DeviceFolders("Floor 1").Devices("Controller1")
+        Dim helper As New Braretix.Gpl.Model.Configuration.Bacnet.BacnetDeviceAsyncConfigurationHelper(New Braretix.Gpl.Model.Configuration.Bacnet.BacnetDeviceConfigurationProcessingTypeChecker())
+        Assert.True(helper.IsConfigurationProcessedAsynchronously(controller))
+        Assert.True(helper.WaitForConfigurationToBeProcessed(controller))
+    End Sub
+
     Public Sub Dispose() Implements IDisposable.Dispose
         m_Server.Dispose()
         m_StandIn.Kill()

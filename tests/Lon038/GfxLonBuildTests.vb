@@ -54,6 +54,8 @@ Public Class GfxLonBuildTests
         WithGfxOn(deviceName, connection,
             Sub(app, main, dialogs)
                 Assert.IsType(platformType, app.DevicePlatform)
+                ' The NeuronChip device version, read from the node object's version properties (165, 166).
+                If TypeOf app.DevicePlatform Is Braretix.Gpl.Model.Platforms.NeuronChip.NeuronChipPlatform Then Assert.Equal(New Version(3, 20), app.DevicePlatform.DeviceVersion)
                 Dim sheet = app.ProjectManager.Project.Documents.OfType(Of Braretix.Gpl.Model.DrawingDocument)().First()
                 Dim blocks = {inputType, inputType, GetType(Braretix.Gpl.Model.Shapes.Blocks.Add), outputType}.Select(Function(t) CType(Activator.CreateInstance(t), Braretix.Gpl.Model.Shapes.Blocks.Block)).ToList()
                 For Each block In blocks

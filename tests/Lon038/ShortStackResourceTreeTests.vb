@@ -2,21 +2,52 @@ Imports System.Reflection
 Imports System.Windows.Forms
 Imports Braretix.Gpl.Model.Configuration.ShortStack
 Imports Braretix.Gpl.UI
+Imports Braretix.Gpl.UI.Startup
 Imports Braretix.Gpl.UI.UIPlatforms.Common.Configuration.ObjectTree
 Imports Braretix.Network.Win.ObjectTree
+Imports Braretix.Plugin
 
 ''' <summary>
-''' GFX on the LNS stand-in's ShortStack controller (Controller2): a network variable added in the resource tree, opened with
-''' Configure... in the Resources Viewer's network variables, is kept in the project saved to the device and opened again;
-''' the save writes the toolbox reference information to the device too.
+''' GFX on the stand-ins' ShortStack controller (Controller2), over LNS and over LonWorks AX: a network variable added in the
+''' resource tree, opened with Configure... in the Resources Viewer's network variables, renamed and given a value, is accepted
+''' by OK (which writes its configuration properties to the device) and kept in the project saved to the device and opened
+''' again; the save writes the toolbox reference information to the device too.
 ''' </summary>
 Public Class ShortStackResourceTreeTests
 
     <Fact>
     Public Sub ANetworkVariableAddedInTheTreeIsKeptInTheSavedProject()
-        GfxLonBuildTests.WithGfxOn("Controller2", Nothing,
+        AddRenameAndSave(Nothing)
+    End Sub
+
+    <Fact>
+    Public Sub ANetworkVariableAddedInTheTreeIsKeptOverLonWorksAX()
+        Dim listener As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        listener.Start()
+        Dim port As Integer = CType(listener.LocalEndpoint, Net.IPEndPoint).Port
+        listener.Stop()
+        Dim folder As String = Path.GetFullPath(Path.Combine(ProgramRun.Beside(""), "..", "..", "..", "stubs", "BcpServer", "bin", "Debug"))
+        Dim standIn = Process.Start(New ProcessStartInfo("mono", String.Format("""{0}"" --port {1} --station ""{2}""", Path.Combine(folder, "BcpServer.exe"), port, Path.Combine(folder, "LonStandIn.xml"))) With {.UseShellExecute = False, .RedirectStandardOutput = True})
+        standIn.StandardOutput.ReadLine()
+        Try
+            AddRenameAndSave(Function()
+                                 Dim handler As New LonAXConnectionHandler()
+                                 CType(handler, IDirectConnectionHandler).Initialize()
+                                 For Each entry In {({"txtAddress", "127.0.0.1"}), ({"txtPort", port.ToString()}), ({"txtUsername", "admin"}), ({"txtPassword", "admin"})}
+                                     handler.Controls.Find(entry(0), True).Single().Text = entry(1)
+                                 Next
+                                 Return handler
+                             End Function)
+        Finally
+            standIn.Kill()
+        End Try
+    End Sub
+
+    Private Shared Sub AddRenameAndSave(connection As Func(Of IDirectConnectionHandler))
+        GfxLonBuildTests.WithGfxOn("Controller2", connection,
             Sub(app, main, dialogs)
                 Dim failure As Exception = Nothing
+                Dim stayedOpen As Boolean
                 Dim poll As New Timer() With {.Interval = 100}
                 AddHandler poll.Tick,
                     Sub()
@@ -27,7 +58,12 @@ Public Class ShortStackResourceTreeTests
                             Dim group = AllObjects(tree.TreeManager.DisplayableObjects).OfType(Of DisplayableResourceGroup)().Single(Function(g) g.ResourceType Is GetType(ShortStackNetworkVariableInputResource))
                             group.Actions.GetActionByKey("Add").InvokeAction(group)
                             Application.DoEvents()
+                            Dim added = CType(AllObjects(group.DisplayableObjects).OfType(Of IDisplayableResource)().Single().Resource, ShortStackNetworkVariableInputResource)
+                            added.Name = "SupplyTemp"
+                            added.CovPeriod.Value = 30
                             CType(tree.Controls.Find("btnOK", True).Single(), Button).PerformClick()
+                            Application.DoEvents()
+                            stayedOpen = tree.Visible
                         Catch ex As Exception
                             failure = ex
                         Finally
@@ -38,8 +74,14 @@ Public Class ShortStackResourceTreeTests
                 Dim viewer = app.ResourcesViewer.ResourceViewers.OfType(Of UIPlatforms.ResourceViewers.ResourceViewGrid)().Single(Function(v) v.ViewerName = "Network Variables")
                 GetType(UIPlatforms.ResourceViewers.ResourceViewGrid).GetMethod("OnContextMenuToolClicked", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(viewer, {viewer.GetContextMenuItem("Configure")})
                 poll.Dispose()
+                Dim tasks = app.ProjectManager.Project.TaskManager ' the rename, sent to the device in the background
+                Dim waited = Stopwatch.StartNew()
+                While tasks.IsProcessingTasks AndAlso waited.ElapsedMilliseconds < 20000
+                    Application.DoEvents()
+                End While
                 Assert.Null(failure)
-                Assert.Equal(1, app.ProjectManager.Project.ResourceManager.GetResources(GetType(ShortStackNetworkVariableInputResource), True).Count)
+                Assert.False(stayedOpen, "OK closes the resource tree")
+                Assert.Empty(dialogs)
 
                 Assert.True(app.SaveProject(), "save") ' File > Save
                 Dim files = CType(app.DevicePlatform.Device, Braretix.Network.Data.Device).DatabaseFiles
@@ -49,7 +91,9 @@ Public Class ShortStackResourceTreeTests
                 Assert.True(app.OpenProject(), "open")
                 Application.DoEvents()
                 Assert.Empty(dialogs)
-                Assert.Equal(1, app.ProjectManager.Project.ResourceManager.GetResources(GetType(ShortStackNetworkVariableInputResource), True).Count)
+                Dim kept = CType(app.ProjectManager.Project.ResourceManager.GetResources(GetType(ShortStackNetworkVariableInputResource), True).Single(), ShortStackNetworkVariableInputResource)
+                Assert.Equal("SupplyTemp", kept.Name)
+                Assert.Equal(30.0, CDbl(kept.CovPeriod.Value))
             End Sub)
     End Sub
 

@@ -6,13 +6,14 @@ Imports Braretix.Scheduler.Model.Data.Lon
 Imports Braretix.Scheduler.Model.Enums
 
 ''' <summary>
-''' The Scheduler (part 011) on the BCP stand-in's LON station (stubs/BcpServer) as its LonWorks AX server type opens it: a weekly
-''' schedule of Controller1 is sent to the device by LON file transfer and read back from it.
+''' The Scheduler (part 011) on the BCP stand-in's LON station (stubs/BcpServer) as its LonWorks AX server type opens it: the
+''' station's ShortStack controller (Controller2, commissioned and online) is a device the Scheduler takes and reads; a weekly
+''' schedule edited is sent to it by LON file transfer and read back from it over a new connection, as after a restart.
 ''' </summary>
 Public Class LonAXSendToDeviceTests
 
     <Fact>
-    Public Sub WeeklyScheduleSentToControllerOneIsReadBack()
+    Public Sub WeeklyScheduleSentToControllerTwoIsReadBack()
         Dim listener As New TcpListener(IPAddress.Loopback, 0)
         listener.Start()
         Dim port As Integer = CType(listener.LocalEndpoint, IPEndPoint).Port
@@ -22,26 +23,35 @@ Public Class LonAXSendToDeviceTests
         standIn.StandardOutput.ReadLine()
         Braretix.Scheduler.SchedulerApplicationRuntimeManager.InitializeDll(New String() {}, True)
         Try
-            Dim context = ObjectServerCreator.CreateAndOpenLonAXObjectServer(New Dictionary(Of String, String) From {
-                {"serverendpoint", "127.0.0.1:" & port}, {"username", "admin"}, {"password", "admin"}, {"autoloadnetworktree", "true"}})
+            Dim connect = Function()
+                              Dim context = ObjectServerCreator.CreateAndOpenLonAXObjectServer(New Dictionary(Of String, String) From {
+                                  {"serverendpoint", "127.0.0.1:" & port}, {"username", "admin"}, {"password", "admin"}, {"autoloadnetworktree", "true"}})
+                              Dim device = CType(context.Server, Braretix.Network.Data.Lon.AX.AXObjectServer).Networks("LON").Devices("Controller2")
+                              Assert.True(Braretix.Scheduler.SchedulerApplication.Instance.IsDeviceSupported(device), "a device the Scheduler takes")
+                              Braretix.Scheduler.SchedulerApplication.Instance.ConnectToDevice(device, False, False, False)
+                              Application.DoEvents()
+                              Assert.True(Braretix.Scheduler.SchedulerApplication.Instance.PlatForm.DeviceIsOnline(True), "online")
+                              Return context
+                          End Function
             Using form As New Braretix.Scheduler.Main()
                 form.Show()
                 Application.DoEvents()
-                Dim app = Braretix.Scheduler.SchedulerApplication.Instance
-                app.ConnectToDevice(CType(context.Server, Braretix.Network.Data.Lon.AX.AXObjectServer).Networks("LON").DeviceFolders("Floor 1").Devices("Controller1"), False, False, False)
-                Application.DoEvents()
-                Dim platform = app.PlatForm
+                Dim context = connect()
+                Dim platform = Braretix.Scheduler.SchedulerApplication.Instance.PlatForm
                 Dim schedule = CType(platform.DataManager.Schedules(0), LonSchedule)
                 schedule.WeekSchedule.DaySchedules(DayOfWeek.Monday).DaySchedule.Add(New LonTimeValue(schedule, #8:00:00 AM#, 1))
                 schedule.WeekSchedule.DaySchedules(DayOfWeek.Monday).DaySchedule.Add(New LonTimeValue(schedule, #5:30:00 PM#, 0))
                 platform.WriteDataToDevice(DataCheckResults.NothingChanged)
+                context.Server.CloseConnection()
 
+                context = connect()
+                platform = Braretix.Scheduler.SchedulerApplication.Instance.PlatForm
                 platform.DataManager.Clear()
                 platform.ReadDataFromDevice()
                 Dim monday = platform.DataManager.Schedules(0).WeekSchedule.DaySchedules(DayOfWeek.Monday).DaySchedule
                 Assert.Equal({"08:00 Unoccupied", "17:30 Occupied"}, monday.Cast(Of Braretix.Scheduler.Model.Data.TimeValue)().Where(Function(t) Not t.EndOfPeriod).Select(Function(t) String.Format("{0:00}:{1:00} {2}", t.Time.Hour, t.Time.Minute, t.Value)))
+                context.Server.CloseConnection()
             End Using
-            context.Server.CloseConnection()
         Finally
             Braretix.Scheduler.SchedulerApplication.Instance?.Dispose()
             standIn.Kill()

@@ -8,7 +8,7 @@ Namespace Lon
     ''' </summary>
     Public MustInherit Class ConfigurationProperty
         Inherits DataEntity
-        Implements IXmlTemplateLoadable
+        Implements IXmlTemplateLoadable, IConfigurationProperty
 
         Public MustOverride ReadOnly Property Elements() As List(Of ConfigurationPropertyElement)
         Public MustOverride ReadOnly Property Flags() As ConfigurationPropertyFlags
@@ -98,6 +98,29 @@ Namespace Lon
             End Get
         End Property
 
+        ' IConfigurationProperty, as the platforms ask for a configuration property.
+        Private ReadOnly Property IConfigurationProperty_Elements As List(Of IConfigurationPropertyElement) Implements IConfigurationProperty.Elements
+            Get
+                Return Me.Elements.Cast(Of IConfigurationPropertyElement)().ToList()
+            End Get
+        End Property
+
+        Private ReadOnly Property IConfigurationProperty_TypeInherited As Boolean Implements IConfigurationProperty.TypeInherited
+            Get
+                Return Me.TypeInherited
+            End Get
+        End Property
+
+        Private ReadOnly Property IConfigurationProperty_DefaultValue As Byte() Implements IConfigurationProperty.DefaultValue
+            Get
+                Return Me.DefaultValue
+            End Get
+        End Property
+
+        Private Sub IConfigurationProperty_Refresh(forceReadFromDevice As Boolean) Implements IConfigurationProperty.Refresh
+            Me.Refresh(forceReadFromDevice)
+        End Sub
+
         Protected Sub New(ByVal owner As RootEntity)
             MyBase.New(owner)
         End Sub
@@ -163,6 +186,7 @@ Namespace Lon
     ''' </summary>
     Public MustInherit Class ConfigurationPropertyElement
         Inherits DataEntity
+        Implements IConfigurationPropertyElement
 
 #Region " RootFieldNode "
 
@@ -286,6 +310,51 @@ Namespace Lon
 #End Region
 
 #Region " Methods "
+
+        ' IConfigurationPropertyElement, as the platforms ask for an element of a configuration property.
+        Private ReadOnly Property IConfigurationPropertyElement_Index As Integer Implements IConfigurationPropertyElement.Index
+            Get
+                Return Me.Index
+            End Get
+        End Property
+
+        Private ReadOnly Property IConfigurationPropertyElement_ConfigurationProperty As IConfigurationProperty Implements IConfigurationPropertyElement.ConfigurationProperty
+            Get
+                Return Me.ConfigurationProperty
+            End Get
+        End Property
+
+        Private ReadOnly Property IConfigurationPropertyElement_QueryPath As String Implements IConfigurationPropertyElement.QueryPath
+            Get
+                Return Me.QueryPath
+            End Get
+        End Property
+
+        Private ReadOnly Property IConfigurationPropertyElement_MemoryOffset As Integer Implements IConfigurationPropertyElement.MemoryOffset
+            Get
+                Return Me.MemoryOffset
+            End Get
+        End Property
+
+        Private ReadOnly Property IConfigurationPropertyElement_UseLeftBytePadding As Boolean Implements IConfigurationPropertyElement.UseLeftBytePadding
+            Get
+                Return Me.UseLeftBytePadding
+            End Get
+        End Property
+
+        Private ReadOnly Property IConfigurationPropertyElement_DefaultValue As Byte() Implements IConfigurationPropertyElement.DefaultValue
+            Get
+                Return Me.DefaultValue
+            End Get
+        End Property
+
+        Private Sub IConfigurationPropertyElement_ResetToDefaultValue() Implements IConfigurationPropertyElement.ResetToDefaultValue
+            Me.ResetToDefaultValue()
+        End Sub
+
+        Private Sub IConfigurationPropertyElement_Refresh(forceReadFromDevice As Boolean) Implements IConfigurationPropertyElement.Refresh
+            Me.Refresh(forceReadFromDevice)
+        End Sub
 
         Protected Sub New(ByVal owner As ConfigurationProperty)
             MyBase.New(owner)

@@ -154,7 +154,7 @@ Namespace Lon
         ''' <summary>
         ''' Lets an element raise the ValueChanged event of its owning entity.
         ''' </summary>
-        Friend Sub NotifyValueChanged(ByVal e As EventArgs) Implements ILonDataObject.NotifyValueChanged
+        Public Sub NotifyValueChanged(ByVal e As EventArgs) Implements ILonDataObject.NotifyValueChanged
             Me.OnValueChanged(e)
         End Sub
 

@@ -1,8 +1,8 @@
 Namespace Lon.AX.Protocol.v3
 
-    ''' <summary> Services of the LON field bus service class; values by position, as the server's. </summary>
+    ''' <summary> Services of the LON field bus service class; numbered after the services the request classes number themselves (0 to 20), so that no two share a number. </summary>
     Public Enum FieldBusServiceCode
-        ReadNetworkVariable
+        ReadNetworkVariable = 21
         WriteNetworkVariable
         ChangeNetworkVariableType
         GetNetworkVariableManagement
