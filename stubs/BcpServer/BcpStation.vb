@@ -8,7 +8,9 @@
 '                                                                        (online="false": GetDeviceState says offline)
 '         <Prop object="8" instance="1001" id="77" value="75050041485531"/> (BACnet property values, ASN.1 hex; index="n" for one array element)
 '         <DeviceFile instance="1" value="4C4F47"/>                        (a File object's content, hex; on LON the FTP file of that index)
-'         <DeviceTemplate programId="...">                                  (a LON device's template: LMOS/LMO, NVS/NV)
+'         <DeviceTemplate programId="...">                                  (a LON device's template: LMOS/LMO, NVS/NV, CPS/CP; an NV's
+'                                                                             typeIndex, scope, typeProgramId, selector and value)
+'         <CpValues value="0314"/>                                          (a LON device's configuration value memory, hex, where its CPs sit)
 '         <DeviceFile instance="0" value="" size="24884"/>                 (size: padded with 0xFF to that length)
 '         <PrivateService number="27" value="01"/>                         (a ConfirmedPrivateTransfer's result, hex)
 '       </Dev> </Fol> </Net>
