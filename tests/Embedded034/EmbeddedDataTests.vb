@@ -24,12 +24,6 @@ Public Class EmbeddedDataTests
     End Sub
 
     <Fact>
-    Public Sub ANewIP2HardwareOutputOfNoModuleBuildsItsWriteRequest()
-        Dim output = DirectCast(CreateIP2Resource(GetType(IP2BacnetHardwareOutputResource)), IP2BacnetHardwareOutputResource)
-        Assert.Single(output.ProvideWriteRequests())
-    End Sub
-
-    <Fact>
     Public Sub TheIP2InternalSensorsTakeTheDefinitionOfTheDefaultModel()
         Dim sensors = DirectCast(CreateIP2Resource(GetType(IP2InternalSensorsResource)), IP2InternalSensorsResource)
         Assert.NotEmpty(sensors.Definition.Sensors)

@@ -15,7 +15,7 @@ Public Class EmulatorRestHostTests
     ''' <summary>Starts the REST host as RestServer does (WebApp.Start of its Startup class).</summary>
     Private Shared Function StartHost(baseAddress As String) As IDisposable
         Dim startup = Type.GetType("Braretix.Emulator.Device.Rest.Configuration.Startup, RALNEZO.Emulator.Device.Rest", True)
-        Dim start = GetType(Microsoft.Owin.Hosting.WebApp).GetMethod("Start").MakeGenericMethod(startup)
+        Dim start = GetType(Microsoft.Owin.Hosting.WebApp).GetMethods().Single(Function(m) m.Name = "Start" AndAlso m.IsGenericMethodDefinition AndAlso m.GetParameters()(0).ParameterType Is GetType(String)).MakeGenericMethod(startup)
         Return DirectCast(start.Invoke(Nothing, New Object() {baseAddress}), IDisposable)
     End Function
 

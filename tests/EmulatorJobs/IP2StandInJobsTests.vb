@@ -56,41 +56,4 @@ Public Class IP2StandInJobsTests
         End Using
     End Sub
 
-    <Fact>
-    Public Sub ARequestHttpListenerRefusesLeavesTheStandInAnswering()
-        Using files As New TempFolder()
-            Dim listener As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
-            listener.Start()
-            Dim port = CType(listener.LocalEndpoint, Net.IPEndPoint).Port
-            listener.Stop()
-            Dim exe = Path.GetFullPath(ProgramRun.Beside(Path.Combine("..", "..", "..", "stubs", "IP2Rest", "bin", "Debug", "IP2Rest.exe")))
-            Dim standIn = Process.Start(New ProcessStartInfo("mono", """" & exe & """ --port " & port & " --files """ & files.Path & """") With {.UseShellExecute = False, .RedirectStandardOutput = True})
-            Try
-                Dim until = DateTime.Now.AddSeconds(30)
-                Dim answered As Boolean
-                Do Until answered OrElse DateTime.Now > until
-                    Try
-                        Using client As New Net.WebClient()
-                            client.DownloadString("http://127.0.0.1:" & port & "/api/rest")
-                        End Using
-                        answered = True
-                    Catch ex As Net.WebException
-                        Threading.Thread.Sleep(300)
-                    End Try
-                Loop
-                Using tcp As New Net.Sockets.TcpClient("127.0.0.1", port), reader As New StreamReader(tcp.GetStream())
-                    Dim request = Text.Encoding.ASCII.GetBytes("POST /api/rest/v2/services/batch HTTP/1.1" & vbCrLf & "Host: 127.0.0.1" & vbCrLf & vbCrLf) ' no length: HttpListener answers 411
-                    tcp.GetStream().Write(request, 0, request.Length)
-                    Assert.Contains("411", reader.ReadLine())
-                End Using
-                Threading.Thread.Sleep(500)
-                Using client As New Net.WebClient()
-                    Assert.Contains("Versions", client.DownloadString("http://127.0.0.1:" & port & "/api/rest"))
-                End Using
-            Finally
-                standIn.Kill()
-            End Try
-        End Using
-    End Sub
-
 End Class

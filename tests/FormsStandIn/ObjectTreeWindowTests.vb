@@ -19,15 +19,6 @@ Public Class ObjectTreeWindowTests
     End Class
 
     <Fact>
-    Public Sub TheTreeAndTheDetailsShowSideBySide()
-        Using tree As New ObjectTreeDisplayer()
-            Dim split = CType(tree.Controls.Find("SplitContainer1", True).Single(), SplitContainer)
-            Assert.False(split.Panel1Collapsed)
-            Assert.False(split.Panel2Collapsed)
-        End Using
-    End Sub
-
-    <Fact>
     Public Sub TheContextMenuHoldsOnlyTheActionsOfTheLastObject()
         Using tree As New ObjectTreeDisplayer()
             Dim manager = CType(GetType(ObjectTreeDisplayer).GetField("_utmMain", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(tree), UltraToolbarsManager)

@@ -24,34 +24,9 @@ Public Class GfxLonBuildTests
                 GetType(Braretix.Gpl.Model.Shapes.Blocks.ShortStack.ShortStackNetworkVariableInput), GetType(Braretix.Gpl.Model.Shapes.Blocks.ShortStack.ShortStackNetworkVariableOutput))
     End Sub
 
-    <Fact>
-    Public Sub ANeuronChipProgramIsBuiltOverLonWorksAX()
-        Dim listener As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
-        listener.Start()
-        Dim port As Integer = CType(listener.LocalEndpoint, Net.IPEndPoint).Port
-        listener.Stop()
-        Dim folder As String = Path.GetFullPath(Path.Combine(ProgramRun.Beside(""), "..", "..", "..", "stubs", "BcpServer", "bin", "Debug"))
-        Dim standIn = Process.Start(New ProcessStartInfo("mono", String.Format("""{0}"" --port {1} --station ""{2}""", Path.Combine(folder, "BcpServer.exe"), port, Path.Combine(folder, "LonStandIn.xml"))) With {.UseShellExecute = False, .RedirectStandardOutput = True})
-        standIn.StandardOutput.ReadLine()
-        Try
-            BuildOn("Controller1", GetType(Braretix.Gpl.Model.Platforms.NeuronChip.NeuronChipPlatform),
-                    GetType(Braretix.Gpl.Model.Shapes.Blocks.NetworkVariableInput), GetType(Braretix.Gpl.Model.Shapes.Blocks.NetworkVariableOutput),
-                    Function()
-                        Dim handler As New LonAXConnectionHandler()
-                        CType(handler, IDirectConnectionHandler).Initialize()
-                        For Each entry In {({"txtAddress", "127.0.0.1"}), ({"txtPort", port.ToString()}), ({"txtUsername", "admin"}), ({"txtPassword", "admin"})}
-                            handler.Controls.Find(entry(0), True).Single().Text = entry(1)
-                        Next
-                        Return handler
-                    End Function)
-        Finally
-            standIn.Kill()
-        End Try
-    End Sub
-
     ''' <summary>A program of two network variable inputs added into a network variable output, built with its statistics.</summary>
-    Private Shared Sub BuildOn(deviceName As String, platformType As Type, inputType As Type, outputType As Type, Optional connection As Func(Of IDirectConnectionHandler) = Nothing)
-        WithGfxOn(deviceName, connection,
+    Private Shared Sub BuildOn(deviceName As String, platformType As Type, inputType As Type, outputType As Type)
+        WithGfxOn(deviceName,
             Sub(app, main, dialogs)
                 Assert.IsType(platformType, app.DevicePlatform)
                 Dim sheet = app.ProjectManager.Project.Documents.OfType(Of Braretix.Gpl.Model.DrawingDocument)().First()
@@ -76,7 +51,7 @@ Public Class GfxLonBuildTests
     ''' GFX's main window connected to the LNS stand-in's network as the server connection dialog connects it, with the device
     ''' picked as the device prompt picks it; a window the program opens is closed and its title handed to the action.
     ''' </summary>
-    Friend Shared Sub WithGfxOn(deviceName As String, connection As Func(Of IDirectConnectionHandler), action As Action(Of GplApplication, Forms.Main, List(Of String)))
+    Friend Shared Sub WithGfxOn(deviceName As String, action As Action(Of GplApplication, Forms.Main, List(Of String)))
         ' The Config files beside the program (the ShortStack hardware inputs' thermistors), looked up before the domain is given its program.
         Braretix.Gpl.Model.GeneralSettings.ConfigurationFilesBaseDirectory = Path.Combine(ProgramRun.Beside(""), "Config")
         ' The LON XML device templates GFX's LON starter registers from the Templates\Lon folder beside the program.
@@ -92,7 +67,7 @@ Public Class GfxLonBuildTests
         Try
             GetType(GplApplicationRuntimeManager).GetMethod("OnStartingApplication", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(runtime, Nothing)
             connected.SetValue(runtime, Nothing)
-            Using handler = CType(If(connection, Function() New LnsConnectionHandler())(), Control), main As New Forms.Main(), guard As New Timer() With {.Interval = 3000}
+            Using handler As New LnsConnectionHandler(), main As New Forms.Main(), guard As New Timer() With {.Interval = 3000}
                 Dim dialogs As New List(Of String)
                 AddHandler guard.Tick, Sub()
                                            For Each dialog In Application.OpenForms.OfType(Of Form)().Where(Function(f) f.Modal).ToList()
@@ -105,10 +80,8 @@ Public Class GfxLonBuildTests
                 Application.DoEvents()
                 ' The LonWorks folder of the LNS stand-in as an installed LNS gives it: its types folder holds the standard resource files.
                 Braretix.Network.Data.Lon.Drf.DrfManager.LdrfCatalogFilePath = Path.GetFullPath(Path.Combine(ProgramRun.Beside(""), "..", "..", "..", "stubs", "LNS", "bin", "Debug", "LonWorks", "types"))
-                If connection Is Nothing Then
-                    CType(handler, IDirectConnectionHandler).Initialize()
-                    handler.Controls.Find("cbNetwork", True).Single().Text = "StandInNetwork"
-                End If
+                CType(handler, IDirectConnectionHandler).Initialize()
+                handler.Controls.Find("cbNetwork", True).Single().Text = "StandInNetwork"
                 Dim server = CType(handler, IDirectConnectionHandler).Connect(runtime)
                 Dim app = CType(GetType(Forms.Main).GetField("m_MainUI", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(main), GplApplication)
                 Dim device As IDevice

@@ -14,7 +14,7 @@ Public Class ShortStackResourceTreeTests
 
     <Fact>
     Public Sub ANetworkVariableAddedInTheTreeIsKeptInTheSavedProject()
-        GfxLonBuildTests.WithGfxOn("Controller2", Nothing,
+        GfxLonBuildTests.WithGfxOn("Controller2",
             Sub(app, main, dialogs)
                 Dim failure As Exception = Nothing
                 Dim poll As New Timer() With {.Interval = 100}

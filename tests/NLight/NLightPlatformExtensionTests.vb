@@ -25,7 +25,9 @@ Public Class NLightPlatformExtensionTests
     <Fact>
     Public Sub BuildingAnIPProjectWarnsOfChannelsMixingTheFirstBridgeAndSpecificBridges()
         ' As NLightApplicationExtension registers it; the IP templates are read again to take in nLight's.
-        NLightApplicationExtensionTests.EnsureRegistered()
+        If Not Platform.GetExtensionsForPlatformType(GetType(IPPlatform)).Contains(GetType(NLightPlatformExtension)) Then
+            DirectCast(New Braretix.Gpl.UI.UIPlatforms.IP.NLight.NLightApplicationExtension(Nothing), Braretix.Gpl.UI.IApplicationExtension).Register()
+        End If
         IPDeviceTemplateManager.Instance.ReloadTemplates()
         Dim ipPlatform As New IPPlatform(New Braretix.Network.Data.DynamicDevice(), Nothing)
         Dim project As New Project()

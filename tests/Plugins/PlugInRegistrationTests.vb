@@ -2,7 +2,7 @@ Imports Braretix.Gpl.Model.Platforms
 Imports Braretix.Gpl.Model.Platforms.Common
 Imports Braretix.Gpl.UI
 
-''' <summary>The plug-ins' model sides as their platforms take them in (002, 005, 006, 022, 026, 031, 035), and their
+''' <summary>The plug-ins' model sides as their platforms take them in (002, 005, 006, 007, 022, 026, 031, 035), and their
 ''' application extensions registering them for their platform as GFX's extension manager calls Register.</summary>
 Public Class PlugInRegistrationTests
 
@@ -34,6 +34,7 @@ Public Class PlugInRegistrationTests
             {New UIPlatforms.IP.MBus.MBusApplicationExtension(Nothing), (GetType(IP.IPPlatform), GetType(IP.MBus.MbusPlatformExtension))},
             {New UIPlatforms.IP.ByteLight.ByteLightApplicationExtension(Nothing), (GetType(IP.IPPlatform), GetType(IP.ByteLight.ByteLightPlatformExtension))},
             {New UIPlatforms.IP.SmartSense.SmartSenseApplicationExtension(Nothing), (GetType(IP.IPPlatform), GetType(IP.SmartSense.SmartSensePlatformExtension))},
+            {New UIPlatforms.IP.NLight.NLightApplicationExtension(Nothing), (GetType(IP.IPPlatform), GetType(IP.NLight.NLightPlatformExtension))},
             {New UIPlatforms.IP2.EnOcean.IP2EnOceanApplicationExtension(Nothing), (GetType(IP2.IP2Platform), GetType(IP2.EnOcean.IP2EnOceanPlatformExtension))},
             {New UIPlatforms.IP2.SmartSense.IP2SmartSenseApplicationExtension(Nothing), (GetType(IP2.IP2Platform), GetType(IP2.SmartSense.IP2SmartSensePlatformExtension))}}
 

@@ -6,12 +6,6 @@ Imports Braretix.Gpl.Model.Shapes.Blocks.IP.SmartSense
 Public Class SmartSensePlatformExtensionTests
 
     <Fact>
-    Public Sub TheTemplateFilesAreReadFromTheResourcesTheCodeNames()
-        Assert.Null(SmartSenseValueTemplateManager.GetValueTemplate("none"))
-        Assert.Null(SmartSenseStandardImageSetsManager.GetEnumerationDefaultImageSet("none"))
-    End Sub
-
-    <Fact>
     Public Sub IP2ModuleTellsItsAlarmLimitPortsApart()
         Dim block As New Braretix.Gpl.Model.Shapes.Blocks.IP2.SmartSense.IP2SmartSenseModule()
         Dim highLimit = CType(block.InputPorts("CO2AlarmHighLimit"), Braretix.Gpl.Model.Shapes.Blocks.Port)

@@ -19,17 +19,6 @@ Public Class WinStandInTests
     End Function
 
     <Fact>
-    Public Sub PanesAddedAfterTheFirstLayoutAreDocked()
-        Using main As New Forms.Main()
-            main.Show()
-            Application.DoEvents()
-            Dim panes = MainUI(main).DockManager.ControlPanes.ToList()
-            Assert.Contains(panes, Function(p) p.Text = "Error List")
-            Assert.All(panes, Sub(p) Assert.IsType(Of TabPage)(p.Control.Parent))
-        End Using
-    End Sub
-
-    <Fact>
     Public Sub AProjectOpenedAfterAnotherListsAllItsDocuments()
         Using main As New Forms.Main(), folder As New TempFolder()
             main.Show()

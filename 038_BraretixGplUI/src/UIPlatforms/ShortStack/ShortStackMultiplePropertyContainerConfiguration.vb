@@ -1,34 +1,13 @@
-Imports Braretix.Network.Win.ObjectTree
-Imports Braretix.Shared.Properties
-
 Namespace UIPlatforms.ShortStack
     ''' <summary>
     ''' Edits several ShortStack property containers at once (a multiple selection in the resource
-    ''' tree). The customization handlers look at PropertyContainers to decide what applies to the
-    ''' whole selection.
+    ''' tree): the BACnet one, holding the selection's containers for the customization handlers.
     ''' </summary>
     Public Class ShortStackMultiplePropertyContainerConfiguration
-        Inherits PropertyContainerDynamicUI
-
-        Private m_Application As GplApplication
-        Public ReadOnly Property Application As GplApplication
-            Get
-                Return m_Application
-            End Get
-        End Property
-
-        ''' <summary>
-        ''' The containers of the selection; the tree manager fills it.
-        ''' </summary>
-        Private m_PropertyContainers As New List(Of IObjectPropertyContainer)
-        Public ReadOnly Property PropertyContainers As List(Of IObjectPropertyContainer)
-            Get
-                Return m_PropertyContainers
-            End Get
-        End Property
+        Inherits Bacnet.BacnetMultiplePropertyContainerConfiguration
 
         Sub New(application As GplApplication)
-            m_Application = application
+            MyBase.New(application)
         End Sub
     End Class
 End Namespace

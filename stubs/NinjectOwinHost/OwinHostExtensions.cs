@@ -1,28 +1,12 @@
-// Stand-in for the OWIN glue of Web API (Owin.WebApiAppBuilderExtensions), Ninject.Web.Common.OwinHost
-// and Ninject.Web.WebApi.OwinHost, which are not served. See README.md, "Stand-ins".
+// Stand-in for Ninject.Web.Common.OwinHost and Ninject.Web.WebApi.OwinHost, which are not served: the two
+// calls the emulator's Startup makes, over the served Owin and Web API OWIN packages. See README.md, "Stand-ins".
 using System;
 using System.Collections.Generic;
 using System.Linq;
 using System.Web.Http;
 using System.Web.Http.Dependencies;
 using Ninject;
-
-namespace Owin
-{
-    /// <summary>
-    /// Stand-in for Web API's OWIN extension: the configuration given is the one the host serves.
-    /// </summary>
-    public static class WebApiAppBuilderExtensions
-    {
-        internal const string ConfigurationKey = "webapi.Configuration";
-
-        public static IAppBuilder UseWebApi(this IAppBuilder builder, HttpConfiguration configuration)
-        {
-            builder.Properties[ConfigurationKey] = configuration;
-            return builder;
-        }
-    }
-}
+using Owin;
 
 namespace Ninject.Web.Common.OwinHost
 {
@@ -33,7 +17,7 @@ namespace Ninject.Web.Common.OwinHost
     {
         internal const string KernelKey = "ninject.Kernel";
 
-        public static global::Owin.IAppBuilder UseNinjectMiddleware(this global::Owin.IAppBuilder app, Func<IKernel> createKernelCallback)
+        public static IAppBuilder UseNinjectMiddleware(this IAppBuilder app, Func<IKernel> createKernelCallback)
         {
             app.Properties[KernelKey] = createKernelCallback();
             return app;
@@ -44,14 +28,15 @@ namespace Ninject.Web.Common.OwinHost
 namespace Ninject.Web.WebApi.OwinHost
 {
     /// <summary>
-    /// Stand-in for Ninject's Web API OWIN glue: controllers and services are resolved from the kernel.
+    /// Stand-in for Ninject's Web API OWIN glue: controllers and services are resolved from the kernel, and
+    /// Web API is added to the pipeline.
     /// </summary>
     public static class WebApiAppBuilderExtensions
     {
-        public static global::Owin.IAppBuilder UseNinjectWebApi(this global::Owin.IAppBuilder app, HttpConfiguration configuration)
+        public static IAppBuilder UseNinjectWebApi(this IAppBuilder app, HttpConfiguration configuration)
         {
             configuration.DependencyResolver = new NinjectDependencyResolver((IKernel)app.Properties[Common.OwinHost.OwinAppBuilderExtensions.KernelKey]);
-            return global::Owin.WebApiAppBuilderExtensions.UseWebApi(app, configuration);
+            return app.UseWebApi(configuration);
         }
 
         private class NinjectDependencyResolver : IDependencyResolver
