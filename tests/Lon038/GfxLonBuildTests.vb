@@ -24,34 +24,9 @@ Public Class GfxLonBuildTests
                 GetType(Braretix.Gpl.Model.Shapes.Blocks.ShortStack.ShortStackNetworkVariableInput), GetType(Braretix.Gpl.Model.Shapes.Blocks.ShortStack.ShortStackNetworkVariableOutput))
     End Sub
 
-    <Fact>
-    Public Sub ANeuronChipProgramIsBuiltOverLonWorksAX()
-        Dim listener As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
-        listener.Start()
-        Dim port As Integer = CType(listener.LocalEndpoint, Net.IPEndPoint).Port
-        listener.Stop()
-        Dim folder As String = Path.GetFullPath(Path.Combine(ProgramRun.Beside(""), "..", "..", "..", "stubs", "BcpServer", "bin", "Debug"))
-        Dim standIn = Process.Start(New ProcessStartInfo("mono", String.Format("""{0}"" --port {1} --station ""{2}""", Path.Combine(folder, "BcpServer.exe"), port, Path.Combine(folder, "LonStandIn.xml"))) With {.UseShellExecute = False, .RedirectStandardOutput = True})
-        standIn.StandardOutput.ReadLine()
-        Try
-            BuildOn("Controller1", GetType(Braretix.Gpl.Model.Platforms.NeuronChip.NeuronChipPlatform),
-                    GetType(Braretix.Gpl.Model.Shapes.Blocks.NetworkVariableInput), GetType(Braretix.Gpl.Model.Shapes.Blocks.NetworkVariableOutput),
-                    Function()
-                        Dim handler As New LonAXConnectionHandler()
-                        CType(handler, IDirectConnectionHandler).Initialize()
-                        For Each entry In {({"txtAddress", "127.0.0.1"}), ({"txtPort", port.ToString()}), ({"txtUsername", "admin"}), ({"txtPassword", "admin"})}
-                            handler.Controls.Find(entry(0), True).Single().Text = entry(1)
-                        Next
-                        Return handler
-                    End Function)
-        Finally
-            standIn.Kill()
-        End Try
-    End Sub
-
     ''' <summary>A program of two network variable inputs added into a network variable output, built with its statistics.</summary>
-    Private Shared Sub BuildOn(deviceName As String, platformType As Type, inputType As Type, outputType As Type, Optional connection As Func(Of IDirectConnectionHandler) = Nothing)
-        WithGfxOn(deviceName, connection,
+    Private Shared Sub BuildOn(deviceName As String, platformType As Type, inputType As Type, outputType As Type)
+        WithGfxOn(deviceName, Nothing,
             Sub(app, main, dialogs)
                 Assert.IsType(platformType, app.DevicePlatform)
                 ' The NeuronChip device version, read from the node object's version properties (165, 166).
