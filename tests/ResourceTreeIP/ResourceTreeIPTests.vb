@@ -95,10 +95,18 @@ Public Class ResourceTreeIPTests
                             Dim enOcean = CType(resourceOf(GetType(EnOcean.EnOceanDeviceResource)).Resource, EnOcean.EnOceanDeviceResource)
                             enOcean.DeviceType.Value = Braretix.Gpl.Model.Configuration.Common.EnOceanDeviceProfileManager.DeviceInfo.Groups.Single().Devices.Single(Function(d) d.Name = "Rocker Switch").EquipmentProfileValue
                             enOcean.RepeatTime.Value = 2
+                            ' A temperature sensor has no repeat time.
+                            add(group(GetType(EnOcean.EnOceanDeviceResource)))
+                            Dim sensor = CType(resourceOf(GetType(EnOcean.EnOceanDeviceResource)).Resource, EnOcean.EnOceanDeviceResource)
+                            sensor.DeviceId.Value = "1"
+                            sensor.DeviceType.Value = Braretix.Gpl.Model.Configuration.Common.EnOceanDeviceProfileManager.DeviceInfo.Groups.Single().Devices.Single(Function(d) d.Name = "Temperature Sensor").EquipmentProfileValue
+                            Application.DoEvents()
                             add(group(GetType(MBus.MBusDeviceResource)))
                             add(group(GetType(ByteLight.ByteLightGroupResource)))
                             add(all().OfType(Of Braretix.Gpl.UIPlatforms.IP.NLight.NLightDisplayableDeviceResourceGroup)().Single())
                             add(group(GetType(SmartSense.SmartSenseModuleResource)))
+                            ' The user selects the BLE Room Devices group: its details show.
+                            GetType(ObjectTreeDisplayer).GetMethod("DisplayObjects", Flags).Invoke(tree, {all().Where(Function(o) o.DisplayName = "BLE Room Devices").ToArray()})
                             Dim errors As New List(Of String)
                             For Each obj In all().OfType(Of ISupportsValidation)()
                                 Try
@@ -142,7 +150,7 @@ Public Class ResourceTreeIPTests
                 Assert.Equal("Supply Temperature", values2.Single().Name)
                 Assert.Equal("Supply air", values2.Single().Description)
                 Assert.Equal(21.0F, values2.Single().DefaultValue.Value)
-                Assert.Equal(2, resources.GetResources(GetType(EnOcean.EnOceanDeviceResource), True).Cast(Of EnOcean.EnOceanDeviceResource)().Single().RepeatTime.Value)
+                Assert.Equal({2, 0}, resources.GetResources(GetType(EnOcean.EnOceanDeviceResource), True).Cast(Of EnOcean.EnOceanDeviceResource)().Select(Function(d) d.RepeatTime.Value))
                 For Each resourceType In {GetType(MBus.MBusDeviceResource), GetType(ByteLight.ByteLightGroupResource), GetType(NLight.NLightDeviceResource), GetType(SmartSense.SmartSenseModuleResource)}
                     Assert.True(resources.GetResources(resourceType, True).Count = 1, resourceType.Name & " is not in the reopened project")
                 Next

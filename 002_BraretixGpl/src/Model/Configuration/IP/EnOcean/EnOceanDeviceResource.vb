@@ -372,9 +372,9 @@ Namespace Model.Configuration.IP.EnOcean
                 ' user already set is kept.
                 Dim wasOperational As Boolean = Me.MaxReceiveTime.GetAttribute(Of OperationalAttribute)().Operational
                 ' Both properties start hidden. Only bindings present in the device profile switch
-                ' them back on.
+                ' them back on; a profile without repeat time hides its (empty) list.
                 Me.MaxReceiveTime.AddAttribute(New OperationalAttribute(False))
-                Me.RepeatTime.AddAttribute(New OperationalAttribute(False))
+                Me.RepeatTime.AddAttribute(New OperationalAttribute(False, PropertyOperationState.Hidden))
                 For Each p As EnOceanDeviceInputPropertyInfo In deviceInfo.DeviceInputProperties
                     Select Case True
                         Case String.Equals(p.BoundProperty, "MaxReceiveTime", StringComparison.InvariantCultureIgnoreCase)
@@ -455,6 +455,13 @@ Namespace Model.Configuration.IP.EnOcean
                 ' Duplicate identifiers are reported as Fatal, unlike the other validation errors.
                 Throw New InvalidConfigurationException("More than one EnOcean devices are using the same identifier.", Nothing, ErrorSeverity.Critical)
             End If
+        End Sub
+
+        ''' <summary>
+        ''' As for the points, a property the profile leaves non-operational (a RepeatTime without choices) is not validated.
+        ''' </summary>
+        Public Overrides Sub ValidateProperty(ByVal prop As ObjectProperty)
+            If prop.IsOperationDisplayable Then MyBase.ValidateProperty(prop)
         End Sub
 
         Public Function IsDeviceIdentifierAlreadyInUse() As Boolean

@@ -112,7 +112,6 @@ Namespace Global.Braretix.Gpl.UIPlatforms.ResourceViewers.IP.SmartSense
       grid.ReadOnly = True
       grid.MultiSelect = False
       grid.SelectionMode = DataGridViewSelectionMode.FullRowSelect
-      grid.AutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.AllCells
       grid.ColumnHeadersDefaultCellStyle.WrapMode = DataGridViewTriState.False
       grid.ColumnHeadersHeightSizeMode = DataGridViewColumnHeadersHeightSizeMode.AutoSize
       grid.Columns.AddRange(New DataGridViewColumn() {iconColumn, entityColumn, descriptionColumn, fillingColumn})
@@ -120,6 +119,8 @@ Namespace Global.Braretix.Gpl.UIPlatforms.ResourceViewers.IP.SmartSense
       grid.RowTemplate.DefaultCellStyle.Padding = New Padding(0, 0, 10, 0)
       grid.RowHeadersVisible = False
       grid.AllowUserToAddRows = False
+      ' Set once the columns are in and the new row is gone: Mono sizes the columns at once.
+      grid.AutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.AllCells
       grid.AllowUserToDeleteRows = False
       grid.AllowUserToResizeRows = False
 
