@@ -105,6 +105,7 @@ Public Class ResourceTreeIPTests
                             add(group(GetType(ByteLight.ByteLightGroupResource)))
                             add(all().OfType(Of Braretix.Gpl.UIPlatforms.IP.NLight.NLightDisplayableDeviceResourceGroup)().Single())
                             add(group(GetType(SmartSense.SmartSenseModuleResource)))
+                            add(group(GetType(BacnetIPLightAndSunblindModuleResource))) ' left without a type
                             ' The user selects the BLE Room Devices group: its details show.
                             GetType(ObjectTreeDisplayer).GetMethod("DisplayObjects", Flags).Invoke(tree, {all().Where(Function(o) o.DisplayName = "BLE Room Devices").ToArray()})
                             Dim errors As New List(Of String)
