@@ -71,6 +71,10 @@ Public Class IP2ImportTests
                     Dim treeDisplayer = GetType(UIPlatform).GetProperty("ResourcesTreeDisplayer")
                     treeDisplayer.SetValue(app.UIPlatform, displayer) ' as while the tree's window is open
                     Dim group = AllObjects(tree.DisplayableObjects).OfType(Of DisplayableResourceGroup)().First(Function(g) g.ResourceType Is GetType(IP2MBusDeviceResource) OrElse g.ResourceType Is GetType(IP2MBusDeviceResource).BaseType)
+                    ' The project already holds a device of its own, which the import keeps.
+                    group.Actions.GetActionByKey("Add").InvokeAction(group)
+                    Dim own = app.ProjectManager.Project.ResourceManager.GetResources(GetType(IP2MBusDeviceResource), True).Cast(Of IP2MBusDeviceResource)().Single()
+                    own.Name = "Water meter"
                     ' The user selects the listed device, clicks Add, and closes the form once it is imported.
                     Dim listed As New List(Of String)
                     Using user As New Timer() With {.Interval = 500}
@@ -81,7 +85,7 @@ Public Class IP2ImportTests
                                                       listed.AddRange(form.Objects.Cast(Of Braretix.Gpl.Model.Configuration.Import.IResourceImportInfo)().Select(Function(i) i.Name & "/" & i.Description))
                                                       form.SetTreeSelectedObjects(form.Objects)
                                                       CType(form.Controls.Find("btnAdd", True).Single(), Button).PerformClick()
-                                                  ElseIf app.ProjectManager.Project.ResourceManager.GetResources(GetType(IP2MBusDeviceResource), True).Count > 0 AndAlso form.ImportWorker.State <> Braretix.Shared.Workers.WorkerState.Working Then
+                                                  ElseIf app.ProjectManager.Project.ResourceManager.GetResources(GetType(IP2MBusDeviceResource), True).Cast(Of IP2MBusDeviceResource)().Any(Function(d) d.Name = "Heat meter") AndAlso form.ImportWorker.State <> Braretix.Shared.Workers.WorkerState.Working Then
                                                       user.Stop()
                                                       form.Close()
                                                   End If
@@ -93,7 +97,9 @@ Public Class IP2ImportTests
                     displayer.TreeManager = Nothing
                     Assert.Equal({"Heat meter/Boiler room"}, listed)
                 End Using
-                Dim imported = app.ProjectManager.Project.ResourceManager.GetResources(GetType(IP2MBusDeviceResource), True).Cast(Of IP2MBusDeviceResource)().Single()
+                Dim devices = app.ProjectManager.Project.ResourceManager.GetResources(GetType(IP2MBusDeviceResource), True).Cast(Of IP2MBusDeviceResource)().ToList()
+                Assert.Equal({"Water meter", "Heat meter"}, devices.Select(Function(d) d.Name))
+                Dim imported = devices(1)
                 Assert.Equal("Heat meter", imported.Name)
                 Assert.Equal("Boiler room", imported.Description)
                 Assert.Equal(5, CInt(imported.PrimaryAddress.Value))

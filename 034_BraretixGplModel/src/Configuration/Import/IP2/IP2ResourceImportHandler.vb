@@ -431,7 +431,7 @@ Namespace Configuration.Import.IP2
             ' first available index from 5. If the project also uses 5, the helper returns a later
             ' index, and the outer loop checks that against the device list again.
             Dim autoIncrementer As CodeLibrary.AutoIncrementHelper = GetAutoIncrementHelper()
-            Dim nextIndex As Integer = autoIncrementer.AutoIncrement(CodeLibrary.AutoIncrementMode.ToNextResource, Me.ImportedObjectType, -1)
+            Dim nextIndex As Integer = autoIncrementer.AutoIncrement(CodeLibrary.AutoIncrementMode.ToNew, Me.ImportedObjectType, -1)
             If mustNotBeKnownByDevice Then
                 Dim deviceIndexes As List(Of Integer) = MyClass.GetKnownDeviceResourceIndexes()
                 While deviceIndexes.Contains(nextIndex)
@@ -441,7 +441,7 @@ Namespace Configuration.Import.IP2
                     End While
 
                     Try
-                        nextIndex = autoIncrementer.AutoIncrement(CodeLibrary.AutoIncrementMode.ToNextResource, Me.ImportedObjectType, nextDeviceIndexTry)
+                        nextIndex = autoIncrementer.AutoIncrement(CodeLibrary.AutoIncrementMode.ToNew, Me.ImportedObjectType, nextDeviceIndexTry)
                     Catch ex As NoMoreResourceAvailableException
                         ' When the project has no free index at or above the device-free
                         ' candidate, the search restarts ignoring the device. The returned index
