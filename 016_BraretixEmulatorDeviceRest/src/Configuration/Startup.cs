@@ -1,4 +1,5 @@
 using System.Net.Http.Formatting;
+using System.Threading.Tasks;
 using System.Web.Http;
 using System.Web.Http.ExceptionHandling;
 using System.Web.Http.Routing;
@@ -41,6 +42,21 @@ namespace Braretix.Emulator.Device.Rest.Configuration
             // the only trace writer.
             config.Services.Add(typeof(IExceptionLogger), logger);
             config.Services.Replace(typeof(ITraceWriter), logger);
+
+            // Mono's HttpListener answers a POST or PUT sent with neither length nor chunks itself (411) and
+            // closes its response, yet still hands the request on: it goes no further, and status 0 leaves
+            // Mono's answer alone (a status set on the closed response fails the host, which ends the process).
+            appBuilder.Use((context, next) =>
+            {
+                var request = context.Get<System.Net.HttpListenerContext>(typeof(System.Net.HttpListenerContext).FullName).Request;
+                if ((request.HttpMethod == "POST" || request.HttpMethod == "PUT") && request.Headers["Content-Length"] == null
+                    && !string.Equals(request.Headers["Transfer-Encoding"], "chunked", System.StringComparison.OrdinalIgnoreCase))
+                {
+                    context.Response.StatusCode = 0;
+                    return Task.FromResult(0);
+                }
+                return next();
+            });
 
             // Configure Owin Kernel
             appBuilder.UseNinjectMiddleware(() => IoCKernel.Instance);
