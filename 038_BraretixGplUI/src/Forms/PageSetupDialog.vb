@@ -336,8 +336,9 @@ Partial Public Class PageSetupDialog
             cboPaperSize.Items.Add(paperSize.PaperName)
             ' The first paper whose width and height equal the default page paper is selected;
             ' with no match the index stays -1. Combo items follow PaperSizes order, which
-            ' cboPageSize_SelectedValueChanged relies on when indexing by SelectedIndex.
-            If pageIndex = -1 AndAlso (paperSize.Width = m_PrintDocument.DefaultPageSettings.PaperSize.Width And paperSize.Height = m_PrintDocument.DefaultPageSettings.PaperSize.Height) Then pageIndex = i
+            ' cboPageSize_SelectedValueChanged relies on when indexing by SelectedIndex. Under Mono
+            ' the default paper and the printer's listed one may differ by a hundredth of an inch.
+            If pageIndex = -1 AndAlso (Math.Abs(paperSize.Width - m_PrintDocument.DefaultPageSettings.PaperSize.Width) <= 1 And Math.Abs(paperSize.Height - m_PrintDocument.DefaultPageSettings.PaperSize.Height) <= 1) Then pageIndex = i
             i += 1
         Next
         cboPaperSize.SelectedIndex = pageIndex
@@ -914,7 +915,9 @@ Partial Public Class PageSetupDialog
     Private Function IsControlValid(ByVal control As Control) As Boolean
         '------------------------------------------------------- business rules
         If control.Controls.Count > 0 Then
-            For Each subControl As Control In control.Controls
+            ' Mono's provider adds its error icon beside the control, in this container, so the
+            ' loop runs over a copy of the controls.
+            For Each subControl As Control In control.Controls.Cast(Of Control).ToList()
                 If Not (IsControlValid(subControl)) Then Return False
             Next
         ElseIf (Not String.IsNullOrEmpty(epMain.GetError(control).Trim)) Then
