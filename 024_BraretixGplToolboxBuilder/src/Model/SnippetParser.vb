@@ -23,9 +23,8 @@ Namespace Model
     End Class
 
     ''' <summary>
-    ''' Loads one snippet file through a SnippetLoader that lives in its own AppDomain, so
-    ''' everything that load brings in can be dropped by unloading that domain. Dispose must be
-    ''' called for the unload to happen.
+    ''' Loads one snippet file through a SnippetLoader that lives in its own AppDomain. Under
+    ''' Mono the domain is not unloaded on Dispose (see Dispose).
     ''' </summary>
     Public Class SnippetParser
         Implements IDisposable
@@ -197,13 +196,11 @@ Namespace Model
 #Region " IDisposable Support "
 
         Public Sub Dispose() Implements IDisposable.Dispose
-            ' A second Dispose returns here, so the domain is unloaded only once. Domain and the
-            ' parser proxy must not be used after the unload.
+            ' A second Dispose returns here. Domain and the parser proxy must not be used after
+            ' it. Mono crashes loading a snippet in a new domain once another was unloaded, so
+            ' the domain is left to end with the program.
             If IsDisposed Then Exit Sub
             IsDisposed = True
-
-            'Unload the appdomain 
-            AppDomain.Unload(m_Domain)
         End Sub
 
 #End Region

@@ -1,0 +1,43 @@
+Imports System.Reflection
+Imports System.Windows.Forms
+Imports Braretix.Gpl.Model
+Imports Braretix.Gpl.Model.CodeLibrary
+Imports Braretix.Gpl.UI
+Imports ToolboxModel = Braretix.Gpl.ToolboxBuilder.Model
+
+''' <summary>The Toolbox Builder (024) laying out the toolbox project of two snippets GFX (038) saved.</summary>
+Public Class ToolboxBuildTests
+
+    <Fact>
+    Public Sub TwoSnippetsLayOutTheToolboxProject()
+        Using folder As New TempFolder()
+            Dim files As New List(Of String)
+            Using main As New Forms.Main()
+                main.Show()
+                Application.DoEvents()
+                Dim app = CType(GetType(Forms.Main).GetField("m_MainUI", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(main), GplApplication)
+                app.CreateNewProject(False)
+                For Each name In {"PumpControl", "FanControl"}
+                    Dim selection As New Shapes.GraphicalObjectCollection()
+                    selection.Add(New Shapes.Blocks.Hysteresis() With {.Name = name & "1"})
+                    files.Add(Path.Combine(folder.Path, name & Braretix.Gpl.Info.Odm.OdmInfo.CodeSnippetSaveExtensions))
+                    CodeLibraryStreamManager.Instance.SaveSnippet(CodeSnippetPlaceHolder.BuildFromObjects(selection, app.DevicePlatform), files.Last())
+                Next
+            End Using
+
+            Dim toolbox As New ToolboxModel.Component() With {.ProgramaticName = "PumpTools"}
+            toolbox.AddNewContainer()
+            For Each snippetFile In files
+                toolbox.AddNewSnipet(toolbox.Containers(0), snippetFile)
+            Next
+            ' As Build › Build Toolbox lays out the project (the build of its DLL resolves the parts beside the program).
+            Dim output = Path.Combine(folder.Path, "project")
+            Directory.CreateDirectory(Path.Combine(output, "Resources"))
+            CType(toolbox.Containers(0), ToolboxModel.IGenerator).GenerateStructure(New ToolboxModel.Builder(toolbox), output)
+            For Each name In {"PumpControl", "FanControl"}
+                Assert.Contains("Class " & name, File.ReadAllText(Path.Combine(output, toolbox.Containers(0).ProgramaticName, name & ".vb")))
+            Next
+        End Using
+    End Sub
+
+End Class
