@@ -1272,7 +1272,7 @@ Namespace Infragistics.Win.UltraWinToolbars
         Public Property RuntimeCustomizationOptions As RuntimeCustomizationOptions
         Public Property ShowToolTips As Boolean = True
         Public Property ShowShortcutsInToolTips As Boolean
-        Public Property ShowQuickCustomizeButton As Boolean
+        Public Property ShowQuickCustomizeButton As Boolean = True
         Public Property MenuAnimationStyle As MenuAnimationStyle
         Public Property SettingsKey As String
         Public Property LockToolbars As Boolean
@@ -1437,7 +1437,13 @@ Namespace Infragistics.Win.UltraWinToolbars
                     Next
                     m_Menu.Items.Add(item)
                 Next
-                For Each t In Ribbon.QuickAccessToolbar.Tools : AddItems(m_Menu.Items, t, True) : Next
+                For Each t In Ribbon.QuickAccessToolbar.Tools.Concat(Ribbon.TabItemToolbar.Tools) : AddItems(m_Menu.Items, t, True) : Next
+                ' The quick access toolbar's quick customize drop-down: More Commands... opens the customize dialog.
+                If ShowQuickCustomizeButton Then
+                    Dim quick As New ToolStripMenuItem(ChrW(&H25BE)) With {.ToolTipText = "Customize Quick Access Toolbar"}
+                    quick.DropDownItems.Add("More Commands...", Nothing, Sub() Customize())
+                    m_Menu.Items.Add(quick)
+                End If
                 topArea.Controls.Add(m_Menu)
                 Dim f = TryCast(m_Container, Form)
                 If f IsNot Nothing Then f.MainMenuStrip = m_Menu
