@@ -1371,10 +1371,29 @@ Namespace Infragistics.Win.UltraWinTree
         Public Property HotTrackingNode As UltraTreeNode
         Public Property SelectionBehavior As SelectionBehavior
 
-        ''' <summary>With hot tracking on, the node under the mouse is the hot-tracked node.</summary>
+        Private m_DragNode As UltraTreeNode
+        Private m_DragBox As Rectangle
+
+        ''' <summary>A left press on a node may start a drag.</summary>
+        Protected Overrides Sub OnMouseDown(e As MouseEventArgs)
+            MyBase.OnMouseDown(e)
+            m_DragNode = If(e.Button = MouseButtons.Left, TryCast(GetNodeAt(e.Location), UltraTreeNode), Nothing)
+            m_DragBox = New Rectangle(e.X - SystemInformation.DragSize.Width \ 2, e.Y - SystemInformation.DragSize.Height \ 2, SystemInformation.DragSize.Width, SystemInformation.DragSize.Height)
+        End Sub
+
+        ''' <summary>With hot tracking on, the node whose text is under the mouse is the hot-tracked node (not over its
+        ''' expansion indicator). Moved past the drag size with the left button down, the pressed node (selected, as the press
+        ''' selects it) starts the selection's drag.</summary>
         Protected Overrides Sub OnMouseMove(e As MouseEventArgs)
-            If Override.HotTracking = DefaultableBoolean.True Then HotTrackingNode = TryCast(GetNodeAt(e.Location), UltraTreeNode)
+            Dim hot = TryCast(GetNodeAt(e.Location), UltraTreeNode)
+            If Override.HotTracking = DefaultableBoolean.True Then HotTrackingNode = If(hot IsNot Nothing AndAlso hot.Bounds.Contains(e.Location), hot, Nothing)
             MyBase.OnMouseMove(e)
+            If m_DragNode IsNot Nothing AndAlso e.Button = MouseButtons.Left AndAlso Not m_DragBox.Contains(e.Location) Then
+                Dim node = m_DragNode
+                m_DragNode = Nothing
+                If Not SelectedNodes.Contains(node) Then SelectedNode = node
+                OnSelectionDragStart()
+            End If
         End Sub
 
         Public Sub RefreshSort()
@@ -1396,11 +1415,6 @@ Namespace Infragistics.Win.UltraWinTree
             Else
                 RefreshSort()
             End If
-        End Sub
-
-        Protected Overrides Sub OnItemDrag(e As ItemDragEventArgs)
-            MyBase.OnItemDrag(e)
-            OnSelectionDragStart()
         End Sub
 
         Public Sub PerformAction(action As UltraTreeAction, shift As Boolean, ctrl As Boolean)
