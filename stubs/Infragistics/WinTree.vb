@@ -1123,7 +1123,18 @@ Namespace Infragistics.Win.UltraWinTree
         Public Property RightImagesSize As Size
         Public Property ScrollBarLook As Object
         Public Property Scrollbars As Scrollbar
+        Private m_CreationFilter As IUIElementCreationFilter
+        ''' <summary>The stand-in makes no UI elements for a creation filter to change. A filter set on a tree without root lines
+        ''' (the skin's, which adds the root nodes' expansion indicators) shows the roots' plus/minus instead.</summary>
         Public Property CreationFilter As IUIElementCreationFilter
+            Get
+                Return m_CreationFilter
+            End Get
+            Set(value As IUIElementCreationFilter)
+                m_CreationFilter = value
+                If value IsNot Nothing Then ShowRootLines = True
+            End Set
+        End Property
         Public Property DrawFilter As IUIElementDrawFilter
         Public Property SynchronizedCheckedState As Boolean
         Public Property AllowAutoDragScrolling As Boolean = True
