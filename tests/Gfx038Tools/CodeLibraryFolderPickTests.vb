@@ -26,6 +26,11 @@ Public Class CodeLibraryFolderPickTests
                     Application.DoEvents()
                     Dim folderBox = dialog.Controls.Find("uceLibraryFolder", True).Single()
                     Dim tree = CType(dialog.Controls.Find("treeView", True).Single(), Infragistics.Win.UltraWinTree.UltraTree)
+                    ' As GFX's skin sets its trees: no root lines, its creation filter adding the roots' expansion indicators.
+                    tree.FullRowSelect = True
+                    tree.ShowLines = False
+                    tree.ShowRootLines = False
+                    tree.CreationFilter = New Braretix.Gpl.Skin.Actions.UltraTreeRootExpansionIndicatorPatcher()
                     Mouse(folderBox, "OnMouseDown", MouseButtons.Left, New Drawing.Point(5, 5))
                     Dim root = tree.Nodes(0)
                     ' The indicator sits in the first indent, left of the library's image and name.
