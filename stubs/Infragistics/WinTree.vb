@@ -1123,7 +1123,18 @@ Namespace Infragistics.Win.UltraWinTree
         Public Property RightImagesSize As Size
         Public Property ScrollBarLook As Object
         Public Property Scrollbars As Scrollbar
+        Private m_CreationFilter As IUIElementCreationFilter
+        ''' <summary>The stand-in makes no UI elements for a creation filter to change. A filter set on a tree without root lines
+        ''' (the skin's, which adds the root nodes' expansion indicators) shows the roots' plus/minus instead.</summary>
         Public Property CreationFilter As IUIElementCreationFilter
+            Get
+                Return m_CreationFilter
+            End Get
+            Set(value As IUIElementCreationFilter)
+                m_CreationFilter = value
+                If value IsNot Nothing Then ShowRootLines = True
+            End Set
+        End Property
         Public Property DrawFilter As IUIElementDrawFilter
         Public Property SynchronizedCheckedState As Boolean
         Public Property AllowAutoDragScrolling As Boolean = True
@@ -1371,10 +1382,29 @@ Namespace Infragistics.Win.UltraWinTree
         Public Property HotTrackingNode As UltraTreeNode
         Public Property SelectionBehavior As SelectionBehavior
 
-        ''' <summary>With hot tracking on, the node under the mouse is the hot-tracked node.</summary>
+        Private m_DragNode As UltraTreeNode
+        Private m_DragBox As Rectangle
+
+        ''' <summary>A left press on a node may start a drag.</summary>
+        Protected Overrides Sub OnMouseDown(e As MouseEventArgs)
+            MyBase.OnMouseDown(e)
+            m_DragNode = If(e.Button = MouseButtons.Left, TryCast(GetNodeAt(e.Location), UltraTreeNode), Nothing)
+            m_DragBox = New Rectangle(e.X - SystemInformation.DragSize.Width \ 2, e.Y - SystemInformation.DragSize.Height \ 2, SystemInformation.DragSize.Width, SystemInformation.DragSize.Height)
+        End Sub
+
+        ''' <summary>With hot tracking on, the node whose text is under the mouse is the hot-tracked node (not over its
+        ''' expansion indicator). Moved past the drag size with the left button down, the pressed node (selected, as the press
+        ''' selects it) starts the selection's drag.</summary>
         Protected Overrides Sub OnMouseMove(e As MouseEventArgs)
-            If Override.HotTracking = DefaultableBoolean.True Then HotTrackingNode = TryCast(GetNodeAt(e.Location), UltraTreeNode)
+            Dim hot = TryCast(GetNodeAt(e.Location), UltraTreeNode)
+            If Override.HotTracking = DefaultableBoolean.True Then HotTrackingNode = If(hot IsNot Nothing AndAlso hot.Bounds.Contains(e.Location), hot, Nothing)
             MyBase.OnMouseMove(e)
+            If m_DragNode IsNot Nothing AndAlso e.Button = MouseButtons.Left AndAlso Not m_DragBox.Contains(e.Location) Then
+                Dim node = m_DragNode
+                m_DragNode = Nothing
+                If Not SelectedNodes.Contains(node) Then SelectedNode = node
+                OnSelectionDragStart()
+            End If
         End Sub
 
         Public Sub RefreshSort()
@@ -1396,11 +1426,6 @@ Namespace Infragistics.Win.UltraWinTree
             Else
                 RefreshSort()
             End If
-        End Sub
-
-        Protected Overrides Sub OnItemDrag(e As ItemDragEventArgs)
-            MyBase.OnItemDrag(e)
-            OnSelectionDragStart()
         End Sub
 
         Public Sub PerformAction(action As UltraTreeAction, shift As Boolean, ctrl As Boolean)
