@@ -3,13 +3,16 @@ Imports System.Net.Sockets
 Imports System.Reflection
 Imports System.Windows.Forms
 Imports Braretix.Gpl.Model
+Imports Braretix.Gpl.Model.Configuration.Bacnet
 Imports Braretix.Gpl.UI
 Imports Braretix.Gpl.UI.Startup
+Imports Braretix.Gpl.UI.UIPlatforms.Common.Configuration.ObjectTree
 Imports Braretix.Gpl.UI.Utils
 Imports Braretix.Network.Data
+Imports Braretix.Network.Win.ObjectTree
 Imports Braretix.Plugin
 
-''' <summary>013's wizard and trend-log chart opened from the GFX program (038), in-process under Xvfb.</summary>
+''' <summary>013's wizard and trend-log chart, the Resources Viewer and the BACnet resource tree of the GFX program (038), in-process under Xvfb.</summary>
 Public Class GfxWizardTrendTests
 
     <Fact>
@@ -49,6 +52,53 @@ Public Class GfxWizardTrendTests
                 Assert.True(trendLog.IsDisposed)
             End Sub)
     End Sub
+
+    <Fact>
+    Public Sub AfterAReconnectTheResourcesViewerShowsTheNewProjectsResources()
+        WithController1(
+            Sub(main, app)
+                Dim controller = app.DevicePlatform.Device
+                app.ConnectToDevice(Nothing, True, False, False) ' disconnected: the platform's viewers are disposed
+                app.ConnectToDevice(controller, True, False, True)
+                app.CreateNewProject(False)
+                Dim resource = app.ProjectManager.Project.ResourceManager.CreateNextResource(GetType(BacnetAnalogValueResource))
+
+                Assert.NotNull(app.ResourcesViewer.ResourceViewers.OfType(Of UIPlatforms.ResourceViewers.Bacnet.ObjectsViewer)().Single().GetResourceWrapperFromResource(resource))
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub AnAnalogValueRenamedInTheResourceTreeKeepsItsNameInTheReopenedProject()
+        WithController1(
+            Sub(main, app)
+                Dim file = Path.Combine(Path.GetTempPath(), "tree-bacnet-" & Guid.NewGuid().ToString("N") & ".gfx")
+                Try
+                    Using tree As New UIPlatforms.Bacnet.BacnetResourceConfigurationTreeManager(app)
+                        tree.InitChanges(True) ' as the tree's window does when shown
+                        Dim group = AllObjects(tree.DisplayableObjects).OfType(Of DisplayableResourceGroup)().First(Function(g) g.ResourceType Is GetType(BacnetAnalogValueResource))
+                        group.Actions.GetActionByKey("Add").InvokeAction(group)
+                        AllObjects(tree.DisplayableObjects).OfType(Of DisplayableResource)().Single(Function(d) TypeOf d.Resource Is BacnetAnalogValueResource).Rename("SupplyTemp")
+                        tree.SaveChanges(True) ' OK
+                    End Using
+                    Assert.True(app.ExportProjectToFile(file, False))
+                    app.CloseProject(False)
+                    Assert.True(app.ImportProjectFromFile(file, False))
+
+                    Assert.Equal("SupplyTemp", app.ProjectManager.Project.ResourceManager.GetResources(GetType(BacnetAnalogValueResource), True).Cast(Of BacnetAnalogValueResource)().Single().Name)
+                Finally
+                    IO.File.Delete(file)
+                End Try
+            End Sub)
+    End Sub
+
+    Private Shared Iterator Function AllObjects(objects As IEnumerable(Of IDisplayableObject)) As IEnumerable(Of IDisplayableObject)
+        For Each obj In objects
+            Yield obj
+            For Each child In AllObjects(obj.DisplayableObjects)
+                Yield child
+            Next
+        Next
+    End Function
 
     ''' <summary>
     ''' GFX's main window with a new project, connected (as in tests/Devices/BacnetAXConnectionTests) to the BCP stand-in's

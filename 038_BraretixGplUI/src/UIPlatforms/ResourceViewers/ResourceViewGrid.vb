@@ -286,6 +286,18 @@ Namespace UIPlatforms.ResourceViewers
             If reloadResources Then ReloadAllResources()
         End Sub
 
+        ''' <summary>
+        ''' A disposed viewer (the old platform's, on a platform change) no longer hears of the
+        ''' application, its project or its resources.
+        ''' </summary>
+        Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+            If disposing Then
+                ClearRows()
+                SetApplication(Nothing, False)
+            End If
+            MyBase.Dispose(disposing)
+        End Sub
+
         Private Sub OnProjectChanged(ByVal sender As Object, ByVal e As ProjectChangedEventArgs)
             AttachResourceManager()
             ReloadAllResources()
