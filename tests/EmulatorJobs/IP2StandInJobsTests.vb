@@ -4,7 +4,7 @@ Imports Braretix.Gpl.Model.Shapes.Blocks
 
 ''' <summary>
 ''' GFX's IP2 jobs against the IP2 controller stand-in (stubs/IP2Rest): a program is sent, and a change made on the
-''' controller is found by GFX's change detection (034), and the project saved to the controller is read back from it.
+''' controller is found by GFX's change detection (034), also at a reconnect's project load, and the project saved to the controller is read back from it.
 ''' </summary>
 Public Class IP2StandInJobsTests
 
@@ -41,6 +41,32 @@ Public Class IP2StandInJobsTests
             changed.WaitForCompletion()
             Assert.Null(changed.Error)
             Dim detail = Assert.Single(Assert.Single(changed.Results, Function(r) r.Change IsNot Nothing).Change.Details)
+            Assert.Equal({"Analog Value 1", "Renamed on the controller"}, {detail.ProjectValue, detail.DeviceValue})
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub OnAReconnectChangeDetectionAtLoadReportsAChangeMadeOnTheController()
+        Using files As New TempFolder(), session As New EmulatorGfxSession(Path.Combine("..", "..", "..", "stubs", "IP2Rest", "bin", "Debug", "IP2Rest.exe"), "--port {0} --files """ & files.Path & """")
+            session.App.ProjectManager.Project.Documents.OfType(Of DrawingDocument)().First().Shapes.Add(New IP2.IP2BacnetAnalogValue())
+            Assert.True(session.App.CompileProject(True, True, True), String.Join(Environment.NewLine, session.Dialogs))
+            Assert.True(session.App.SaveProject(), String.Join(Environment.NewLine, session.Dialogs))
+            Using client = session.Client()
+                Dim uri = session.Url & "/v2/services/bacnet/local/objects/analog-value/1"
+                Dim value = Newtonsoft.Json.Linq.JObject.Parse(client.DownloadString(uri))
+                value("object-name") = "Renamed on the controller"
+                client.Headers(Net.HttpRequestHeader.ContentType) = "application/json"
+                client.UploadString(uri, "PUT", value.ToString())
+            End Using
+            ' Connected again (the viewers of the first connection are disposed): the project is read from the controller.
+            Dim device = session.App.DevicePlatform.Device
+            session.App.ConnectToDevice(Nothing, False, False, False)
+            session.App.ConnectToDevice(device, True, True, True)
+            Dim manager = IP2ChangeDetectionManager.GetGlobalInstance(session.App.ProjectManager.Project)
+
+            Assert.NotNull(manager)
+            Assert.True(EmulatorGfxSession.WaitFor(Function() manager.DetectionResults.Any(Function(r) r.Change IsNot Nothing), 60), String.Join(Environment.NewLine, session.Dialogs))
+            Dim detail = Assert.Single(manager.DetectionResults.Single(Function(r) r.Change IsNot Nothing).Change.Details)
             Assert.Equal({"Analog Value 1", "Renamed on the controller"}, {detail.ProjectValue, detail.DeviceValue})
         End Using
     End Sub

@@ -19,7 +19,7 @@ Namespace Configuration.IP2.ChangeDetection
 		''' <summary>
 		''' Gets/sets whether the differences between project and device configurations is checked automatically when a project is loaded
 		''' </summary>
-		<ConfigurationProperty("autoCheckAtProjectLoad")>
+		<ConfigurationProperty("autoCheckAtProjectLoad", DefaultValue:=True)>
 		Public Property AutoCheckAtProjectLoad() As Boolean
 			Get
 				Return CBool(Me(_AutoCheckAtProjectLoad))
