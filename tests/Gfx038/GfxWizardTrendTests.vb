@@ -77,7 +77,9 @@ Public Class GfxWizardTrendTests
                         tree.InitChanges(True) ' as the tree's window does when shown
                         Dim group = AllObjects(tree.DisplayableObjects).OfType(Of DisplayableResourceGroup)().First(Function(g) g.ResourceType Is GetType(BacnetAnalogValueResource))
                         group.Actions.GetActionByKey("Add").InvokeAction(group)
-                        AllObjects(tree.DisplayableObjects).OfType(Of DisplayableResource)().Single(Function(d) TypeOf d.Resource Is BacnetAnalogValueResource).Rename("SupplyTemp")
+                        ' Renamed in the details of the value chosen in the tree (the name its node shows).
+                        Dim value = AllObjects(tree.DisplayableObjects).OfType(Of DisplayableResource)().Single(Function(d) TypeOf d.Resource Is BacnetAnalogValueResource)
+                        CType(value.Container, Braretix.Gpl.Model.Configuration.Common.ViewModel.ComponentViewModel).Name.Value = "SupplyTemp"
                         tree.SaveChanges(True) ' OK
                     End Using
                     Assert.True(app.ExportProjectToFile(file, False))

@@ -163,8 +163,9 @@ Namespace Configuration.Bacnet.ViewModel
 
     Protected Overrides Sub OnPropertyChanged(e As PropertyValueChangedEventArgs)
       ' The check on RootEvent.ValueChanged skips events where the value did not really change.
-      ' The base handler still runs for every property.
-      If e.Property.Name = NameOf(BacnetObjectResource.ObjectName) AndAlso e.RootEvent.ValueChanged Then
+      ' The base handler still runs for every property. The view's own Name (renamed in the tree's
+      ' details) names the resource as its object name does.
+      If (e.Property.Name = NameOf(BacnetObjectResource.ObjectName) OrElse e.Property Is Name) AndAlso e.RootEvent.ValueChanged Then
         If ModelResource IsNot Nothing AndAlso Not m_Manual Then
           Try
             m_Manual = True
