@@ -40,3 +40,15 @@ Public Class TempFolder
         End Try
     End Sub
 End Class
+
+''' <summary>The objects of a resource tree and all below them.</summary>
+Public Module DisplayableObjects
+    Public Iterator Function AllObjects(objects As IEnumerable(Of Braretix.Network.Win.ObjectTree.IDisplayableObject)) As IEnumerable(Of Braretix.Network.Win.ObjectTree.IDisplayableObject)
+        For Each obj In objects
+            Yield obj
+            For Each child In AllObjects(obj.DisplayableObjects)
+                Yield child
+            Next
+        Next
+    End Function
+End Module

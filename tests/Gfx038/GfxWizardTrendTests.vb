@@ -93,15 +93,6 @@ Public Class GfxWizardTrendTests
             End Sub)
     End Sub
 
-    Private Shared Iterator Function AllObjects(objects As IEnumerable(Of IDisplayableObject)) As IEnumerable(Of IDisplayableObject)
-        For Each obj In objects
-            Yield obj
-            For Each child In AllObjects(obj.DisplayableObjects)
-                Yield child
-            Next
-        Next
-    End Function
-
     ''' <summary>
     ''' GFX's main window with a new project, connected (as in tests/Devices/BacnetAXConnectionTests) to the BCP stand-in's
     ''' Controller1, so that the window has its BACnet device platform.

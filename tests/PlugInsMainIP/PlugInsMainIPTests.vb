@@ -110,13 +110,4 @@ Public Class PlugInsMainIPTests
         Assert.NotNull(common.GroupDefinitionManager)
     End Sub
 
-    Private Shared Iterator Function AllObjects(objects As IEnumerable(Of IDisplayableObject)) As IEnumerable(Of IDisplayableObject)
-        For Each obj In objects
-            Yield obj
-            For Each child In AllObjects(obj.DisplayableObjects)
-                Yield child
-            Next
-        Next
-    End Function
-
 End Class

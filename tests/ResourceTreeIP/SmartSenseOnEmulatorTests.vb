@@ -108,13 +108,4 @@ Public Class SmartSenseOnEmulatorTests
         End Try
     End Sub
 
-    Private Shared Iterator Function AllObjects(objects As IEnumerable(Of IDisplayableObject)) As IEnumerable(Of IDisplayableObject)
-        For Each obj In objects
-            Yield obj
-            For Each child In AllObjects(obj.DisplayableObjects)
-                Yield child
-            Next
-        Next
-    End Function
-
 End Class

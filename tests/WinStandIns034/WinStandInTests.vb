@@ -95,15 +95,6 @@ Public Class WinStandInTests
         End Using
     End Sub
 
-    Private Shared Iterator Function AllObjects(objects As IEnumerable(Of IDisplayableObject)) As IEnumerable(Of IDisplayableObject)
-        For Each obj In objects
-            Yield obj
-            For Each child In AllObjects(obj.DisplayableObjects)
-                Yield child
-            Next
-        Next
-    End Function
-
     Private Shared Function AllNodes(nodes As TreeNodesCollection) As IEnumerable(Of UltraTreeNode)
         Return nodes.SelectMany(Function(n) {n}.Concat(AllNodes(n.Nodes)))
     End Function
