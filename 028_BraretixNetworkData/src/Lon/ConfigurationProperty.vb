@@ -14,7 +14,7 @@ Namespace Lon
         Public MustOverride ReadOnly Property Flags() As ConfigurationPropertyFlags
         Public MustOverride ReadOnly Property TypeIndex() As Integer
         Public MustOverride ReadOnly Property TypeScope() As Drf.FileScope
-        Public MustOverride ReadOnly Property TypeInherited() As Boolean
+        Public MustOverride ReadOnly Property TypeInherited() As Boolean Implements IConfigurationProperty.TypeInherited
         Public MustOverride ReadOnly Property IsNci() As Boolean
 
         Public Overrides ReadOnly Property RootFieldNode() As Drf.TreeNodeBase
@@ -92,7 +92,7 @@ Namespace Lon
         ''' Elements return this by default; ResetToDefaultValue passes Nothing on as the raw value
         ''' when no override supplies one.
         ''' </summary>
-        Public Overridable ReadOnly Property DefaultValue As Byte()
+        Public Overridable ReadOnly Property DefaultValue As Byte() Implements IConfigurationProperty.DefaultValue
             Get
                 Return Nothing
             End Get
@@ -105,22 +105,6 @@ Namespace Lon
             End Get
         End Property
 
-        Private ReadOnly Property IConfigurationProperty_TypeInherited As Boolean Implements IConfigurationProperty.TypeInherited
-            Get
-                Return Me.TypeInherited
-            End Get
-        End Property
-
-        Private ReadOnly Property IConfigurationProperty_DefaultValue As Byte() Implements IConfigurationProperty.DefaultValue
-            Get
-                Return Me.DefaultValue
-            End Get
-        End Property
-
-        Private Sub IConfigurationProperty_Refresh(forceReadFromDevice As Boolean) Implements IConfigurationProperty.Refresh
-            Me.Refresh(forceReadFromDevice)
-        End Sub
-
         Protected Sub New(ByVal owner As RootEntity)
             MyBase.New(owner)
         End Sub
@@ -132,7 +116,7 @@ Namespace Lon
             Me.Refresh(False)
         End Sub
 
-        Public Overloads Sub Refresh(ByVal forceReadFromDevice As Boolean)
+        Public Overloads Sub Refresh(ByVal forceReadFromDevice As Boolean) Implements IConfigurationProperty.Refresh
             For Each element As ConfigurationPropertyElement In Me.Elements
                 element.Refresh(forceReadFromDevice)
             Next
@@ -196,9 +180,9 @@ Namespace Lon
 
 #Region " Properties "
 
-        Public MustOverride ReadOnly Property Index() As Int32
+        Public MustOverride ReadOnly Property Index() As Int32 Implements IConfigurationPropertyElement.Index
 
-        Public MustOverride ReadOnly Property MemoryOffset As Integer
+        Public MustOverride ReadOnly Property MemoryOffset As Integer Implements IConfigurationPropertyElement.MemoryOffset
 
         ''' <summary>
         ''' The name always comes from the owning property; setting it always throws.
@@ -279,7 +263,7 @@ Namespace Lon
             End Get
         End Property
 
-        Public Overrides ReadOnly Property QueryPath() As String
+        Public Overrides ReadOnly Property QueryPath() As String Implements IConfigurationPropertyElement.QueryPath
             Get
                 If Me.Owner Is Nothing Then Return String.Empty
                 ' E.g. owner path "P" and index 1 give P/Elements:Index=1.
@@ -291,13 +275,13 @@ Namespace Lon
         ''' When true, ResetRootField resizes carried-over raw values with left padding, taking the
         ''' sign of the new node into account.
         ''' </summary>
-        Protected Overridable ReadOnly Property UseLeftBytePadding() As Boolean
+        Protected Overridable ReadOnly Property UseLeftBytePadding() As Boolean Implements IConfigurationPropertyElement.UseLeftBytePadding
             Get
                 Return False
             End Get
         End Property
 
-        Public Overridable ReadOnly Property DefaultValue As Byte()
+        Public Overridable ReadOnly Property DefaultValue As Byte() Implements IConfigurationPropertyElement.DefaultValue
             Get
                 If Me.ConfigurationProperty IsNot Nothing Then
                     Return Me.ConfigurationProperty.DefaultValue
@@ -312,49 +296,11 @@ Namespace Lon
 #Region " Methods "
 
         ' IConfigurationPropertyElement, as the platforms ask for an element of a configuration property.
-        Private ReadOnly Property IConfigurationPropertyElement_Index As Integer Implements IConfigurationPropertyElement.Index
-            Get
-                Return Me.Index
-            End Get
-        End Property
-
         Private ReadOnly Property IConfigurationPropertyElement_ConfigurationProperty As IConfigurationProperty Implements IConfigurationPropertyElement.ConfigurationProperty
             Get
                 Return Me.ConfigurationProperty
             End Get
         End Property
-
-        Private ReadOnly Property IConfigurationPropertyElement_QueryPath As String Implements IConfigurationPropertyElement.QueryPath
-            Get
-                Return Me.QueryPath
-            End Get
-        End Property
-
-        Private ReadOnly Property IConfigurationPropertyElement_MemoryOffset As Integer Implements IConfigurationPropertyElement.MemoryOffset
-            Get
-                Return Me.MemoryOffset
-            End Get
-        End Property
-
-        Private ReadOnly Property IConfigurationPropertyElement_UseLeftBytePadding As Boolean Implements IConfigurationPropertyElement.UseLeftBytePadding
-            Get
-                Return Me.UseLeftBytePadding
-            End Get
-        End Property
-
-        Private ReadOnly Property IConfigurationPropertyElement_DefaultValue As Byte() Implements IConfigurationPropertyElement.DefaultValue
-            Get
-                Return Me.DefaultValue
-            End Get
-        End Property
-
-        Private Sub IConfigurationPropertyElement_ResetToDefaultValue() Implements IConfigurationPropertyElement.ResetToDefaultValue
-            Me.ResetToDefaultValue()
-        End Sub
-
-        Private Sub IConfigurationPropertyElement_Refresh(forceReadFromDevice As Boolean) Implements IConfigurationPropertyElement.Refresh
-            Me.Refresh(forceReadFromDevice)
-        End Sub
 
         Protected Sub New(ByVal owner As ConfigurationProperty)
             MyBase.New(owner)
@@ -369,7 +315,7 @@ Namespace Lon
         ''' RootFieldNode creates the tree lazily. The holder is saved and ValueChanged raised only
         ''' for a newly built tree or when the server value changed the holder.
         ''' </summary>
-        Public Overloads Sub Refresh(ByVal forceReadFromDevice As Boolean)
+        Public Overloads Sub Refresh(ByVal forceReadFromDevice As Boolean) Implements IConfigurationPropertyElement.Refresh
             Dim isNew As Boolean
             Dim serverValue() As Byte = Me.GetRawValueFromServer(forceReadFromDevice)
             isNew = Not Me.RootFieldCreated
@@ -523,7 +469,7 @@ Namespace Lon
         ''' <summary>
         ''' Read-only elements are left untouched.
         ''' </summary>
-        Public Overridable Sub ResetToDefaultValue()
+        Public Overridable Sub ResetToDefaultValue() Implements IConfigurationPropertyElement.ResetToDefaultValue
             If Not Me.ReadOnly Then
                 Me.RawValue = Me.DefaultValue
             End If
