@@ -529,7 +529,18 @@ Namespace Infragistics.Win.UltraWinToolbars
             Dim m = ToolbarsManager
             If m IsNot Nothing Then m.ShowPopup(Key)
         End Sub
+        Private m_Checked As Boolean
+        ''' <summary>A segmented state button's state; setting it raises ToolClick like a click.</summary>
         Public Property Checked As Boolean
+            Get
+                Return m_Checked
+            End Get
+            Set(value As Boolean)
+                If m_Checked = value Then Return
+                m_Checked = value
+                OnToolClick()
+            End Set
+        End Property
         Public Event BeforeToolDropdown As BeforeToolDropdownEventHandler
         Friend Sub RaiseBeforeToolDropdown(e As BeforeToolDropdownEventArgs)
             RaiseEvent BeforeToolDropdown(Me, e)
@@ -1546,6 +1557,7 @@ Namespace Infragistics.Win.UltraWinToolbars
                 Dim allowAllUp = setKey Is Nothing OrElse Not OptionSets.Exists(setKey) OrElse OptionSets(setKey).AllowAllUp
                 If Not s.Checked OrElse allowAllUp Then
                     s.Checked = Not s.Checked
+                    If tool IsNot root Then tool.RaiseToolClick(New ToolClickEventArgs(tool, Nothing))
                     Return
                 End If
             End If

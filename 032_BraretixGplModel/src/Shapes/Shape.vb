@@ -29,6 +29,7 @@ Namespace Shapes
     Implements IComponent
     Implements IGraphicalObject
     Implements ICustomTypeDescriptor
+    Implements IRemovable
 
     Public Const NamePathSeparator As String = "/"
 
@@ -390,7 +391,7 @@ Namespace Shapes
       Remove(Nothing)
     End Sub
 
-    Public Overridable Sub Remove(ByVal undoCommand As CompositeCommand)
+    Public Overridable Sub Remove(ByVal undoCommand As CompositeCommand) Implements IRemovable.Remove
       If (m_Document IsNot Nothing) Then
         ' The undo entry is recorded before the removal, and only when the shape belongs to a
         ' document. A shape without a document is left untouched and adds no command.

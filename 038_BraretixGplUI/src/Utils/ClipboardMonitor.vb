@@ -213,7 +213,9 @@ Namespace Utils
                 ' Set calls into a single check.
                 If m_BackgroundLock.WaitOne(1000, False) Then
                     Try
-                        CheckClipboard()
+                        ' Mono's X11 clipboard serves one thread: the check runs on the main form's.
+                        Dim mgr As ISynchronizeInvoke = GplApplicationRuntimeManager.Instance.MainForm
+                        If mgr IsNot Nothing AndAlso mgr.InvokeRequired Then mgr.Invoke(New Action(AddressOf CheckClipboard), Nothing) Else CheckClipboard()
                     Catch ex As Exception
                         ' Errors are swallowed, so the thread survives and the previous status
                         ' stays unchanged.

@@ -434,6 +434,9 @@ Namespace Shapes.Ports
             ' no-path marks.
             Dim noPath As Boolean = Me.Path.GetUpperBound(0) = 0
             Me.PaintPath(g, penLink, Me.m_GlobalManager.Percent, paintShadow)
+            ' The output's value (a debugged program's), also at the input's end with far debug values.
+            Me.m_OutputPort.PaintValue(g, True)
+            If Me.m_GlobalManager.DisplayFarDebugValues Then Me.m_InputPort.PaintValue(g, True)
             If paintPort OrElse noPath Then
                 Me.m_InputPort.Paint(g, brushport, penport)
                 Me.m_OutputPort.Paint(g, brushport, penport)
