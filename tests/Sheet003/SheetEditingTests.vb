@@ -49,4 +49,40 @@ Public Class SheetEditingTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub ADebuggedOutputsValueIsPaintedBesideItsPort()
+        Dim sheet As New DrawingDocument("Sheet")
+        Dim source As New Absolute() With {.Location = New Point(96, 96)}
+        Dim target As New Absolute() With {.Location = New Point(384, 192)}
+        sheet.Shapes.Add(source)
+        sheet.Shapes.Add(target)
+        Block.CreateLink(CType(source.OutputPorts(0), IOutputPort), CType(target.InputPorts(0), IInputPort))
+
+        Using form As New Form() With {.Size = New Size(800, 600)}, edit As New GraphEdit() With {.Dock = DockStyle.Fill}
+            form.Controls.Add(edit)
+            form.Show()
+            edit.Document = sheet
+            Application.DoEvents()
+            Dim manager = CType(GetType(GraphEdit).GetProperty("GlobalManager", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(edit), Braretix.Gpl.Graphics.Edit.GlobalManager)
+            Dim images = CType(GetType(Braretix.Gpl.Graphics.Edit.Images.ImageManager).GetField("m_Images", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(manager.ImageManager), Bitmap())
+            Dim imageOf = Function() As Bitmap
+                              manager.ImageManager.Redraw(Nothing, manager, Nothing)
+                              Return New Bitmap(images(Braretix.Gpl.Graphics.Edit.Enums.Images.Base))
+                          End Function
+            Using before = imageOf()
+                ' As the debugger reports the running program's value of the source's output.
+                edit.ShowValue(CType(source.OutputPorts(0), IOutputPort), 7.75, "7.75")
+                Using after = imageOf()
+                    Dim changed = 0
+                    For y = 0 To after.Height - 1
+                        For x = 0 To after.Width - 1
+                            If after.GetPixel(x, y) <> before.GetPixel(x, y) Then changed += 1
+                        Next
+                    Next
+                    Assert.True(changed > 20, changed.ToString())
+                End Using
+            End Using
+        End Using
+    End Sub
+
 End Class
