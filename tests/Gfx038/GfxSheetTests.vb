@@ -65,7 +65,7 @@ Public Class GfxSheetTests
                 Dim app = OpenSheet(main, sheet)
                 Dim controller = CType(app.ProjectManager.ActiveDocument, Documents.DrawingDocumentController)
                 app.CopyManager.CopySelectedShapes(controller)
-                For pasted = 1 To 5
+                For pasted = 1 To 10
                     Dim until = DateTime.Now.AddSeconds(10)
                     While Not ClipboardMonitor.IsSomethingCopied AndAlso DateTime.Now < until
                         Application.DoEvents()
