@@ -213,9 +213,10 @@ Namespace Utils
                 ' Set calls into a single check.
                 If m_BackgroundLock.WaitOne(1000, False) Then
                     Try
-                        ' Mono's X11 clipboard serves one thread: the check runs on the main form's.
+                        ' Mono's X11 clipboard serves one thread (a second one reading its events breaks reads and
+                        ' can take the event a scroll waits for): the check runs on the main form's, once there is one.
                         Dim mgr As ISynchronizeInvoke = GplApplicationRuntimeManager.Instance.MainForm
-                        If mgr IsNot Nothing AndAlso mgr.InvokeRequired Then mgr.Invoke(New Action(AddressOf CheckClipboard), Nothing) Else CheckClipboard()
+                        If mgr IsNot Nothing Then mgr.Invoke(New Action(AddressOf CheckClipboard), Nothing)
                     Catch ex As Exception
                         ' Errors are swallowed, so the thread survives and the previous status
                         ' stays unchanged.
