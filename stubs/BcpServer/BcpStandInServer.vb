@@ -175,8 +175,8 @@ Public Class BcpStandInServer
 
     ''' <summary>A LON device's state: its station file state (s), as the device reports it.</summary>
     Private Function AnswerLonDeviceState(request As Lon.GetDeviceStateRequest) As Byte()
-        Dim device As XElement = m_Station.FindNode(request.DeviceHandle)
-        If device Is Nothing OrElse device.Name <> "Dev" Then Return LonAnswer(PduType.Error, LonGetDeviceStateService, New Lon.FieldBusErrorResponse With {.ResponseCode = Lon.FieldBusResponseCode.Failed})
+        Dim device As XElement = FindLonDevice(request.DeviceHandle)
+        If device Is Nothing Then Return LonFailed(LonGetDeviceStateService)
         Return LonAnswer(PduType.Response, LonGetDeviceStateService, New Lon.GetDeviceStateSuccessResponse With {
             .NetworkInterfaceName = request.NetworkInterfaceName, .DeviceHandle = request.DeviceHandle, .DeviceSubnetId = request.DeviceSubnetId,
             .DeviceNodeId = request.DeviceNodeId, .NodeState = CType(CInt(device.Attribute("s")), Braretix.Network.Data.Lon.DeviceState)})
@@ -185,7 +185,7 @@ Public Class BcpStandInServer
     ''' <summary>A LON device's template (its LonMark objects and network variables): the DeviceTemplate element of its station file entry.</summary>
     Private Function AnswerLonDeviceTemplate(request As Lon.GetDeviceTemplateRequest) As Byte()
         Dim template As XElement = m_Station.FindNode(request.DeviceHandle)?.Element("DeviceTemplate")
-        If template Is Nothing Then Return LonAnswer(PduType.Error, LonGetDeviceTemplateService, New Lon.FieldBusErrorResponse With {.ResponseCode = Lon.FieldBusResponseCode.Failed})
+        If template Is Nothing Then Return LonFailed(LonGetDeviceTemplateService)
         Return LonAnswer(PduType.Response, LonGetDeviceTemplateService, New Lon.GetDeviceTemplateSuccessResponse With {
             .NetworkInterfaceName = request.NetworkInterfaceName, .DeviceHandle = request.DeviceHandle, .DeviceSubnetId = request.DeviceSubnetId,
             .DeviceNodeId = request.DeviceNodeId, .XmlTemplate = template.ToString()})
@@ -193,8 +193,8 @@ Public Class BcpStandInServer
 
     ''' <summary>A LON device's file (FTP): up to BufferLength bytes from StartPosition of its DeviceFile element of that index (none: empty).</summary>
     Private Function AnswerLonReadFtp(request As Lon.ReadFtpRequest) As Byte()
-        Dim device As XElement = m_Station.FindNode(request.DeviceHandle)
-        If device Is Nothing OrElse device.Name <> "Dev" Then Return LonAnswer(PduType.Error, LonReadFtpService, New Lon.FieldBusErrorResponse With {.ResponseCode = Lon.FieldBusResponseCode.Failed})
+        Dim device As XElement = FindLonDevice(request.DeviceHandle)
+        If device Is Nothing Then Return LonFailed(LonReadFtpService)
         Dim file As XElement = device.Elements("DeviceFile").FirstOrDefault(Function(x) CInt(x.Attribute("instance")) = request.FileIndex)
         Dim data As Byte() = If(file Is Nothing, New Byte() {}, FromHex(CStr(file.Attribute("value"))))
         Return LonAnswer(PduType.Response, LonReadFtpService, New Lon.ReadFtpSuccessResponse With {
@@ -204,8 +204,8 @@ Public Class BcpStandInServer
 
     ''' <summary>A write to a LON device's file (FTP): the bytes are kept from StartPosition in its DeviceFile element of that index (made if missing).</summary>
     Private Function AnswerLonWriteFtp(request As Lon.WriteFtpRequest) As Byte()
-        Dim device As XElement = m_Station.FindNode(request.DeviceHandle)
-        If device Is Nothing OrElse device.Name <> "Dev" Then Return LonAnswer(PduType.Error, LonWriteFtpService, New Lon.FieldBusErrorResponse With {.ResponseCode = Lon.FieldBusResponseCode.Failed})
+        Dim device As XElement = FindLonDevice(request.DeviceHandle)
+        If device Is Nothing Then Return LonFailed(LonWriteFtpService)
         Dim file As XElement = device.Elements("DeviceFile").FirstOrDefault(Function(x) CInt(x.Attribute("instance")) = request.FileIndex)
         If file Is Nothing Then
             file = New XElement("DeviceFile", New XAttribute("instance", request.FileIndex), New XAttribute("value", ""))
@@ -224,8 +224,8 @@ Public Class BcpStandInServer
     ''' (the CpValues element of its station file entry, hex; bytes past its end read 0), where its template's CPs sit.
     ''' </summary>
     Private Function AnswerLonReadCp(request As Lon.ReadConfigurationPropertyRequest) As Byte()
-        Dim device As XElement = m_Station.FindNode(request.DeviceHandle)
-        If device Is Nothing OrElse device.Name <> "Dev" Then Return LonAnswer(PduType.Error, LonReadCpService, New Lon.FieldBusErrorResponse With {.ResponseCode = Lon.FieldBusResponseCode.Failed})
+        Dim device As XElement = FindLonDevice(request.DeviceHandle)
+        If device Is Nothing Then Return LonFailed(LonReadCpService)
         Dim memory As Byte() = FromHex(If(CStr(device.Element("CpValues")?.Attribute("value")), ""))
         Dim values As New List(Of Byte())
         For i As Integer = 0 To request.Offset.Count - 1
@@ -240,8 +240,8 @@ Public Class BcpStandInServer
 
     ''' <summary>A write of configuration property values: each Value kept from its Offset in the device's CpValues element (made if missing).</summary>
     Private Function AnswerLonWriteCp(request As Lon.WriteConfigurationPropertyRequest) As Byte()
-        Dim device As XElement = m_Station.FindNode(request.DeviceHandle)
-        If device Is Nothing OrElse device.Name <> "Dev" Then Return LonAnswer(PduType.Error, LonWriteCpService, New Lon.FieldBusErrorResponse With {.ResponseCode = Lon.FieldBusResponseCode.Failed})
+        Dim device As XElement = FindLonDevice(request.DeviceHandle)
+        If device Is Nothing Then Return LonFailed(LonWriteCpService)
         If device.Element("CpValues") Is Nothing Then device.Add(New XElement("CpValues", New XAttribute("value", "")))
         Dim memory As Byte() = FromHex(CStr(device.Element("CpValues").Attribute("value")))
         For i As Integer = 0 To request.Offset.Count - 1
@@ -256,8 +256,8 @@ Public Class BcpStandInServer
 
     ''' <summary>The network variables of a LON device's template by index (NV elements), or Nothing for a device or index it lacks.</summary>
     Private Function FindLonNvs(request As Lon.FieldBusConfirmedRequest, indexes As List(Of Integer)) As List(Of XElement)
-        Dim device As XElement = m_Station.FindNode(request.DeviceHandle)
-        If device Is Nothing OrElse device.Name <> "Dev" Then Return Nothing
+        Dim device As XElement = FindLonDevice(request.DeviceHandle)
+        If device Is Nothing Then Return Nothing
         Dim nvs As List(Of XElement) = indexes.Select(Function(index) device.Descendants("NV").FirstOrDefault(Function(nv) CInt(nv.Attribute("index")) = index)).ToList()
         Return If(nvs.Contains(Nothing), Nothing, nvs)
     End Function
@@ -269,7 +269,7 @@ Public Class BcpStandInServer
     Private Function AnswerLonNvManagement(request As Lon.GetNetworkVariableManagementRequest) As Byte()
         Dim service As Integer = Lon.FieldBusServiceCode.GetNetworkVariableManagement
         Dim nvs As List(Of XElement) = FindLonNvs(request, request.NetworkVariableIndex)
-        If nvs Is Nothing OrElse nvs.Any(Function(nv) nv.Attribute("typeIndex") Is Nothing) Then Return LonAnswer(PduType.Error, service, New Lon.FieldBusErrorResponse With {.ResponseCode = Lon.FieldBusResponseCode.Failed})
+        If nvs Is Nothing OrElse nvs.Any(Function(nv) nv.Attribute("typeIndex") Is Nothing) Then Return LonFailed(service)
         Return LonAnswer(PduType.Response, service, New Lon.GetNetworkVariableManagementSuccessResponse With {
             .NetworkInterfaceName = request.NetworkInterfaceName, .DeviceHandle = request.DeviceHandle, .DeviceSubnetId = request.DeviceSubnetId, .DeviceNodeId = request.DeviceNodeId,
             .TypeIndex = nvs.Select(Function(nv) CInt(nv.Attribute("typeIndex"))).ToArray(),
@@ -283,7 +283,7 @@ Public Class BcpStandInServer
     Private Function AnswerLonReadNv(request As Lon.ReadNetworkVariableRequest) As Byte()
         Dim service As Integer = Lon.FieldBusServiceCode.ReadNetworkVariable
         Dim nvs As List(Of XElement) = FindLonNvs(request, request.NetworkVariableIndex)
-        If nvs Is Nothing Then Return LonAnswer(PduType.Error, service, New Lon.FieldBusErrorResponse With {.ResponseCode = Lon.FieldBusResponseCode.Failed})
+        If nvs Is Nothing Then Return LonFailed(service)
         Return LonAnswer(PduType.Response, service, New Lon.ReadNetworkVariableSuccessResponse With {
             .NetworkInterfaceName = request.NetworkInterfaceName, .DeviceHandle = request.DeviceHandle, .DeviceSubnetId = request.DeviceSubnetId, .DeviceNodeId = request.DeviceNodeId,
             .Value = nvs.Select(Function(nv) If(nv.Attribute("value") Is Nothing, New Byte(CInt(nv.Attribute("length")) - 1) {}, FromHex(CStr(nv.Attribute("value"))))).ToArray(),
@@ -294,13 +294,24 @@ Public Class BcpStandInServer
     Private Function AnswerLonWriteNv(request As Lon.WriteNetworkVariableRequest) As Byte()
         Dim service As Integer = Lon.FieldBusServiceCode.WriteNetworkVariable
         Dim nvs As List(Of XElement) = FindLonNvs(request, request.NetworkVariableIndex)
-        If nvs Is Nothing Then Return LonAnswer(PduType.Error, service, New Lon.FieldBusErrorResponse With {.ResponseCode = Lon.FieldBusResponseCode.Failed})
+        If nvs Is Nothing Then Return LonFailed(service)
         For i As Integer = 0 To nvs.Count - 1
             nvs(i).SetAttributeValue("value", BitConverter.ToString(request.Value(i)).Replace("-", ""))
         Next
         Return LonAnswer(PduType.Response, service, New Lon.WriteNetworkVariableSuccessResponse With {
             .NetworkInterfaceName = request.NetworkInterfaceName, .DeviceHandle = request.DeviceHandle, .DeviceSubnetId = request.DeviceSubnetId, .DeviceNodeId = request.DeviceNodeId,
             .ValueResponseCode = nvs.Select(Function(nv) Lon.FieldBusResponseCode.OK).ToArray()})
+    End Function
+
+    ''' <summary>The station's LON device of a field bus request's handle, or Nothing where the handle names no device.</summary>
+    Private Function FindLonDevice(handle As String) As XElement
+        Dim device As XElement = m_Station.FindNode(handle)
+        Return If(device IsNot Nothing AndAlso device.Name = "Dev", device, Nothing)
+    End Function
+
+    ''' <summary>A LON field bus service's failure answer.</summary>
+    Private Shared Function LonFailed(service As Integer) As Byte()
+        Return LonAnswer(PduType.Error, service, New Lon.FieldBusErrorResponse With {.ResponseCode = Lon.FieldBusResponseCode.Failed})
     End Function
 
     ''' <summary>Payload of a LON field bus response: service class, 1, PDU type, service, response code, then the encoded object.</summary>
