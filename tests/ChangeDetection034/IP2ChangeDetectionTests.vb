@@ -70,6 +70,8 @@ Public Class IP2ChangeDetectionTests
         changed.WaitForCompletion()
         Dim detail = Assert.Single(Assert.Single(changed.Results).Change.Details)
         Assert.Equal({"Up", "Down"}, {detail.ProjectValue, detail.DeviceValue})
+        ' The manager takes the results when the item's Done state reaches it, just after the wait ends.
+        Threading.SpinWait.SpinUntil(Function() manager.DetectionResults.Count > 0, 5000)
         Assert.Same(detail, Assert.Single(manager.DetectionResults).Change.Details.Single())
     End Sub
 
