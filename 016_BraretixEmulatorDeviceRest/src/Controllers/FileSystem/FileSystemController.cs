@@ -157,13 +157,17 @@ namespace Braretix.Emulator.Device.Rest.Controllers.FileSystem
         {
             try
             {
+                // The files root (no path) is a folder: it is listed (as XML), never read as a file
+                if (path == null && encode == "bin")
+                    encode = "xml";
+
                 if (encode == "bin")
                 {
                     return await ReadFile(path);
                 }
 
                 MediaTypeWithQualityHeaderValue accept = Request.Headers.Accept?.FirstOrDefault(value => string.Equals(value.MediaType, "application/octet-stream", StringComparison.InvariantCultureIgnoreCase));
-                if (accept != null)
+                if (accept != null && path != null)
                 {
                     return await ReadFile(path);
                 }
