@@ -28,15 +28,15 @@ namespace Ninject.Web.Common.OwinHost
 namespace Ninject.Web.WebApi.OwinHost
 {
     /// <summary>
-    /// Stand-in for Ninject's Web API OWIN glue: controllers and services are resolved from the kernel, and
-    /// Web API is added to the pipeline.
+    /// Stand-in for Ninject's Web API OWIN glue: controllers and services are resolved from the kernel (the
+    /// caller adds Web API to the pipeline).
     /// </summary>
     public static class WebApiAppBuilderExtensions
     {
         public static IAppBuilder UseNinjectWebApi(this IAppBuilder app, HttpConfiguration configuration)
         {
             configuration.DependencyResolver = new NinjectDependencyResolver((IKernel)app.Properties[Common.OwinHost.OwinAppBuilderExtensions.KernelKey]);
-            return app.UseWebApi(configuration);
+            return app;
         }
 
         private class NinjectDependencyResolver : IDependencyResolver

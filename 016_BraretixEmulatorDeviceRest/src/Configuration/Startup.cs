@@ -61,9 +61,11 @@ namespace Braretix.Emulator.Device.Rest.Configuration
             // Configure Owin Kernel
             appBuilder.UseNinjectMiddleware(() => IoCKernel.Instance);
 
-            // configure owin <-> ninject -> web api (UseNinjectWebApi adds Web API itself: a second
-            // UseWebApi on this configuration fails each request no route matches with a 500)
+            // configure owin <-> ninject -> web api
             appBuilder.UseNinjectWebApi(config);
+
+            // configure web api
+            appBuilder.UseWebApi(config);
 
             // Makes sure routes and services are set up before the first request; any route
             // attribute errors show here.
