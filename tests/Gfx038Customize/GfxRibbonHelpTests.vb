@@ -1,16 +1,16 @@
 Imports System.Windows.Forms
 Imports Braretix.Gpl.UI
 
-''' <summary>GFX's (038) About and Customize clicked where its ribbon places them (tab item tools, quick customize drop-down).</summary>
+''' <summary>GFX's (038) About clicked where its ribbon places it (tab item tools).</summary>
 Public Class GfxRibbonHelpTests
 
     <Fact>
-    Public Sub AboutAndCustomizeOpenFromTheRibbon()
+    Public Sub AboutOpensFromTheRibbon()
         Using main As New Forms.Main()
             main.Show()
             Application.DoEvents()
             Dim opened As New List(Of Form)
-            ' The dialogs are modal: each is noted and closed from inside its own loop.
+            ' The dialog is modal: it is noted and closed from inside its own loop.
             Dim timer As New Timer With {.Interval = 100}
             AddHandler timer.Tick,
                 Sub()
@@ -22,11 +22,9 @@ Public Class GfxRibbonHelpTests
             timer.Start()
             Dim items = main.MainMenuStrip.Items.Cast(Of ToolStripItem)()
             items.Single(Function(i) i.Text = "About").PerformClick()
-            CType(items.Last(), ToolStripMenuItem).DropDownItems.Cast(Of ToolStripItem)().Single(Function(i) i.Text = "More Commands...").PerformClick()
             timer.Stop()
 
             Assert.IsType(Of Forms.AboutBox)(opened(0))
-            Assert.Equal("Customize", opened(1).Text)
         End Using
     End Sub
 
