@@ -63,10 +63,10 @@ Namespace Model.Data.Lon
         Protected Overrides Sub ReadDefaultValueFromXml(ByVal root As XmlElement)
             MyBase.ReadDefaultValueFromXml(root)
             ' GetSupportScheduleTypes always returns two entries, so this always holds. The type
-            ' read from XML is always replaced by Enumerated.
+            ' code read from XML is always replaced by Enumerated; the enumeration read with it
+            ' (the Enum element, the Occupancy values) stays the schedule's Type.
             If GetSupportScheduleTypes.Length <= 2 Then
                 TypeCode = ScheduleType.Enumerated
-                Type = Convert.GetSystemType(ScheduleType.Enumerated)
             End If
         End Sub
 
