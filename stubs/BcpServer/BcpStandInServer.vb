@@ -196,7 +196,7 @@ Public Class BcpStandInServer
         Dim device As XElement = FindLonDevice(request.DeviceHandle)
         If device Is Nothing Then Return LonFailed(LonReadFtpService)
         Dim file As XElement = device.Elements("DeviceFile").FirstOrDefault(Function(x) CInt(x.Attribute("instance")) = request.FileIndex)
-        Dim data As Byte() = If(file Is Nothing, New Byte() {}, FromHex(CStr(file.Attribute("value"))))
+        Dim data As Byte() = If(file Is Nothing, New Byte() {}, LonFileData(file))
         Return LonAnswer(PduType.Response, LonReadFtpService, New Lon.ReadFtpSuccessResponse With {
             .NetworkInterfaceName = request.NetworkInterfaceName, .DeviceHandle = request.DeviceHandle, .DeviceSubnetId = request.DeviceSubnetId,
             .DeviceNodeId = request.DeviceNodeId, .Data = data.Skip(request.StartPosition).Take(request.BufferLength).ToArray()})
@@ -211,12 +211,19 @@ Public Class BcpStandInServer
             file = New XElement("DeviceFile", New XAttribute("instance", request.FileIndex), New XAttribute("value", ""))
             device.Add(file)
         End If
-        Dim data As Byte() = FromHex(CStr(file.Attribute("value")))
+        Dim data As Byte() = LonFileData(file)
         If data.Length < request.StartPosition + request.Data.Length Then Array.Resize(data, request.StartPosition + request.Data.Length)
         Array.Copy(request.Data, 0, data, request.StartPosition, request.Data.Length)
         file.SetAttributeValue("value", BitConverter.ToString(data).Replace("-", ""))
         Return LonAnswer(PduType.Response, LonWriteFtpService, New Lon.FieldBusSuccessResponse With {
             .NetworkInterfaceName = request.NetworkInterfaceName, .DeviceHandle = request.DeviceHandle, .DeviceSubnetId = request.DeviceSubnetId, .DeviceNodeId = request.DeviceNodeId})
+    End Function
+
+    ''' <summary>A LON device's FTP file: its value, then 0xFF up to its size (blank flash, where nothing was written yet).</summary>
+    Private Shared Function LonFileData(file As XElement) As Byte()
+        Dim data As Byte() = FromHex(CStr(file.Attribute("value")))
+        Dim size As Integer = If(file.Attribute("size") Is Nothing, 0, CInt(file.Attribute("size")))
+        Return data.Concat(Enumerable.Repeat(CByte(&HFF), Math.Max(0, size - data.Length))).ToArray()
     End Function
 
     ''' <summary>

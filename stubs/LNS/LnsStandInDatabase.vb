@@ -14,7 +14,7 @@
 '             <Cp name="nciLocation" typeIndex="17" scope="0" length="31" dimension="1" format="SCPTlocation" value=""/>
 '                                                   (an Nv holds its own Cp elements the same way)
 '           </LonMarkObject>
-'           <Nv .../>  <MessageTag name="msg_out"/>  <File index="1" value="0102"/>
+'           <Nv .../>  <MessageTag name="msg_out"/>  <File index="1" value="0102"/>  (size="n": 0xFF up to n bytes)
 '         </Device>
 '       </Subsystem>
 '     </Network>
@@ -80,7 +80,9 @@ Namespace Echelon.LNS.Interop
                 .HasBeenCommissioned = Text(element, "commissioned") = "true"}
             LoadInterface(element, device.Interface)
             For Each file As XElement In element.Elements("File")
-                device.Files(Number(file, "index")) = Bytes(file)
+                ' A size longer than the value: 0xFF up to that length (blank flash, where nothing was written yet).
+                Dim content As Byte() = Bytes(file)
+                device.Files(Number(file, "index")) = content.Concat(Enumerable.Repeat(CByte(&HFF), Math.Max(0, Number(file, "size") - content.Length))).ToArray()
             Next
 
             Dim templateName As String = Text(element, "template")

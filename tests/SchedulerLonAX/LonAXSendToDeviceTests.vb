@@ -58,4 +58,41 @@ Public Class LonAXSendToDeviceTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub ImportFromDeviceOfControllerTwoWithNoScheduleYetShowsAnEmptySchedule()
+        Dim listener As New TcpListener(IPAddress.Loopback, 0)
+        listener.Start()
+        Dim port As Integer = CType(listener.LocalEndpoint, IPEndPoint).Port
+        listener.Stop()
+        Dim folder As String = Path.GetFullPath(Path.Combine(ProgramRun.Beside(""), "..", "..", "..", "stubs", "BcpServer", "bin", "Debug"))
+        Dim standIn = Process.Start(New ProcessStartInfo("mono", String.Format("""{0}"" --port {1} --station ""{2}""", Path.Combine(folder, "BcpServer.exe"), port, Path.Combine(folder, "LonStandIn.xml"))) With {.UseShellExecute = False, .RedirectStandardOutput = True})
+        standIn.StandardOutput.ReadLine()
+        Braretix.Scheduler.SchedulerApplicationRuntimeManager.InitializeDll(New String() {}, True)
+        Try
+            Using form As New Braretix.Scheduler.Main()
+                form.Show()
+                Application.DoEvents()
+                Dim context = ObjectServerCreator.CreateAndOpenLonAXObjectServer(New Dictionary(Of String, String) From {
+                    {"serverendpoint", "127.0.0.1:" & port}, {"username", "admin"}, {"password", "admin"}, {"autoloadnetworktree", "true"}})
+                Dim app = Braretix.Scheduler.SchedulerApplication.Instance
+                app.ConnectToDevice(CType(context.Server, Braretix.Network.Data.Lon.AX.AXObjectServer).Networks("LON").Devices("Controller2"), False, False, False)
+                Application.DoEvents()
+
+                ' Import From Device as the menu runs it, then the effective period's redraw timer (60 ms, every third tick) has its turn.
+                Dim controls As Func(Of Control, IEnumerable(Of Control)) = Function(c) c.Controls.Cast(Of Control)().SelectMany(Function(x) {x}.Concat(controls(x)))
+                controls(form).OfType(Of ToolStrip)().SelectMany(Function(s) s.Items.OfType(Of ToolStripItem)()).First(Function(i) i.Text = "Import From Device").PerformClick()
+                Dim until = Date.Now.AddSeconds(1)
+                While Date.Now < until
+                    Application.DoEvents()
+                End While
+                Assert.True(app.PlatForm.DataManager.Schedules(0).IsEmpty())
+                Assert.Equal(Braretix.Scheduler.UI.Enums.StaticMonthMenu.Any, app.ScheduleManager.ScheduleEffectiveDateRangeManager.CalendarEntryManager.DateTimeDateRangeStart.Month())
+                context.Server.CloseConnection()
+            End Using
+        Finally
+            Braretix.Scheduler.SchedulerApplication.Instance?.Dispose()
+            standIn.Kill()
+        End Try
+    End Sub
+
 End Class
