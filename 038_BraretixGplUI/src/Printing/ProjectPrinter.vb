@@ -108,6 +108,8 @@ Namespace Printing
             Dim printDlg As New PrintDialog()
 
             Dim multiDoc As New MultiPrintDocument(SetupPrintDocuments(selectedDocuments))
+            ' Mono's print job takes its paper and orientation from the job's own page settings.
+            multiDoc.DefaultPageSettings = CreateNewPrintDocument().DefaultPageSettings
 
             ' Add report
             If report IsNot Nothing Then

@@ -1,0 +1,45 @@
+Imports System.Drawing.Printing
+Imports System.Reflection
+Imports System.Windows.Forms
+Imports Braretix.Gpl.Model
+Imports Braretix.Gpl.UI
+
+''' <summary>GFX's (038) Print Project to the machine's printer (the README's CUPS PDF printer, which writes the printing user's ~/PDF).</summary>
+Public Class ProjectPrintTests
+
+    <Fact>
+    Public Sub PrintProjectPrintsOnThePageSetupsPaperAndOrientation()
+        Using main As New Forms.Main()
+            main.Show()
+            Application.DoEvents()
+            Dim app = CType(GetType(Forms.Main).GetField("m_MainUI", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(main), GplApplication)
+            app.CreateNewProject(False)
+            ' A5 landscape chosen in Page Setup, which the Print Project dialog hands to its printer.
+            Dim setup = app.DefaultPrintDocument.DefaultPageSettings
+            setup.PaperSize = app.DefaultPrintDocument.PrinterSettings.PaperSizes.Cast(Of PaperSize)().First(Function(p) p.PaperName = "A5")
+            setup.Landscape = True
+            Dim printer As New Printing.ProjectPrinter() With {.PrinterSettings = app.DefaultPrintDocument.PrinterSettings, .PageSettings = setup}
+            Dim home = File.ReadAllLines("/etc/passwd").Select(Function(l) l.Split(":"c)).First(Function(f) f(0) = Environment.UserName)(5)
+            Dim folder = Path.Combine(home, "PDF")
+            Dim before = If(Directory.Exists(folder), Directory.GetFiles(folder, "*.pdf"), New String() {})
+            Dim timer As New Timer With {.Interval = 100}
+            AddHandler timer.Tick, Sub()
+                                       Dim ok = Application.OpenForms.OfType(Of Form)().Where(Function(f) f.Modal).Select(Function(f) f.AcceptButton).OfType(Of Button)().FirstOrDefault()
+                                       If ok Is Nothing Then Return
+                                       timer.Stop()
+                                       ok.PerformClick() ' the print dialog's OK
+                                   End Sub
+            timer.Start()
+            printer.PrintDocuments(app.ProjectManager.Project.Documents.OfType(Of DrawingDocument)().ToList(), Nothing, Nothing)
+            timer.Dispose()
+            Dim printed As String = Nothing
+            Assert.True(EmulatorGfxSession.WaitFor(Function()
+                                                       printed = If(Directory.Exists(folder), Directory.GetFiles(folder, "*.pdf").Except(before).FirstOrDefault(), Nothing)
+                                                       Return printed IsNot Nothing
+                                                   End Function, 30))
+            Threading.Thread.Sleep(1000)
+            Assert.Contains("/MediaBox [0 0 594 420]", File.ReadAllText(printed)) ' A5 landscape, in points
+        End Using
+    End Sub
+
+End Class
