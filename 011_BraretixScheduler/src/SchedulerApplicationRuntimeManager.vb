@@ -298,6 +298,11 @@ Public Class SchedulerApplicationRuntimeManager
 		' User settings are saved only when the application stops normally through this
 		' override.
 		My.Settings.Save()
+		' The server is closed with no window left to pass its events to: left open, its reader
+		' would report a lost connection to the closed window as the process ends.
+		Dim server As IObjectServer = PluginStarter?.ConnectionContext?.Server
+		If TypeOf server Is IEventSynchronizable Then CType(server, IEventSynchronizable).Synchronizer = Nothing
+		If server IsNot Nothing Then server.CloseConnection()
 	End Sub
 
 End Class

@@ -32,4 +32,39 @@ Public Class SchedulerConnectionTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub ExitClosesTheServerConnection()
+        Dim listener As New TcpListener(IPAddress.Loopback, 0)
+        listener.Start()
+        Dim port As Integer = CType(listener.LocalEndpoint, IPEndPoint).Port
+        listener.Stop()
+        Dim exe As String = Path.GetFullPath(Path.Combine(ProgramRun.Beside(""), "..", "..", "..", "stubs", "BcpServer", "bin", "Debug", "BcpServer.exe"))
+        Dim standIn = Process.Start(New ProcessStartInfo("mono", """" & exe & """ --port " & port) With {.UseShellExecute = False, .RedirectStandardOutput = True})
+        standIn.StandardOutput.ReadLine()
+        Braretix.Scheduler.SchedulerApplicationRuntimeManager.InitializeDll(New String() {}, True)
+        Dim runtime = Braretix.Scheduler.SchedulerApplicationRuntimeManager.Instance
+        ' The device picker the connection opens is cancelled, as by a user who picks no device.
+        Dim picker As New System.Windows.Forms.Timer With {.Interval = 200}
+        AddHandler picker.Tick, Sub() System.Windows.Forms.Application.OpenForms.OfType(Of Braretix.Scheduler.Utils.SelectDeviceMultiple)().ToList().ForEach(Sub(f) f.Close())
+        Try
+            Using form As New Braretix.Scheduler.Main()
+                form.Show()
+                System.Windows.Forms.Application.DoEvents()
+                picker.Start()
+                ' As BacnetAXConnectionHandler.Connect joins the server to the application.
+                PluginStartupManager.RegisterStarterType(GetType(Braretix.Scheduler.SchedulerBacnetPluginStarter))
+                PluginStartupManager.GetPluginStarter("bcsv3", runtime).SetConnectionContext(ObjectServerCreator.CreateAndOpenBacnetObjectServer(New Dictionary(Of String, String) From {
+                    {"serverendpoint", "localhost:" & port}, {"autoloadnetworktree", "True"}, {"username", "admin"}, {"password", "admin"}, {"directconnection", "True"}}))
+                picker.Stop()
+                ' File > Exit closes the window; the application then stops as after Application.Run.
+                form.Close()
+            End Using
+            GetType(ApplicationRuntimeManager).GetMethod("StopApplication", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(runtime, Nothing)
+            Assert.False(runtime.PluginStarter.ConnectionContext.Server.IsOpen)
+        Finally
+            Braretix.Scheduler.SchedulerApplication.Instance?.Dispose()
+            standIn.Kill()
+        End Try
+    End Sub
+
 End Class
