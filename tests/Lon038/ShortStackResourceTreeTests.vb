@@ -9,7 +9,7 @@ Imports Braretix.Plugin
 
 ''' <summary>
 ''' GFX on the stand-ins' ShortStack controller (Controller2), over LNS and over LonWorks AX: a network variable added in the
-''' resource tree, opened with Configure... in the Resources Viewer's network variables, renamed and given a value, is accepted
+''' resource tree, opened with Configure... in the Resources Viewer's network variables, renamed in its details' Name field and given a value, is accepted
 ''' by OK (which writes its configuration properties to the device) and kept in the project saved to the device and opened
 ''' again; the save writes the toolbox reference information to the device too.
 ''' </summary>
@@ -58,8 +58,9 @@ Public Class ShortStackResourceTreeTests
                             Dim group = AllObjects(tree.TreeManager.DisplayableObjects).OfType(Of DisplayableResourceGroup)().Single(Function(g) g.ResourceType Is GetType(ShortStackNetworkVariableInputResource))
                             group.Actions.GetActionByKey("Add").InvokeAction(group)
                             Application.DoEvents()
-                            Dim added = CType(AllObjects(group.DisplayableObjects).OfType(Of IDisplayableResource)().Single().Resource, ShortStackNetworkVariableInputResource)
-                            added.Name = "SupplyTemp"
+                            Dim node = AllObjects(group.DisplayableObjects).OfType(Of DisplayableResource)().Single()
+                            Dim added = CType(node.Resource, ShortStackNetworkVariableInputResource)
+                            CType(node.Container, Braretix.Gpl.Model.Configuration.Common.ViewModel.ComponentViewModel).Name.Value = "SupplyTemp" ' its details' Name field
                             added.CovPeriod.Value = 30
                             CType(tree.Controls.Find("btnOK", True).Single(), Button).PerformClick()
                             Application.DoEvents()

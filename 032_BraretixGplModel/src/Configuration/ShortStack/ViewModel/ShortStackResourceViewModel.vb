@@ -354,7 +354,8 @@ Public Class ShortStackResourceViewModel
 
     ''' <summary>
     ''' m_Manual guards against re-entry: while this handler sets ObjectName, OnPropertyChanged does
-    ''' not write the name back to the model. Finally resets the flag even if the set throws.
+    ''' not write the name back to the model, so the handler names the model itself (a rename in the
+    ''' tree's details). Finally resets the flag even if the set throws.
     ''' </summary>
     Private Sub OnResourceNameChanged(sender As Object, e As PropertyValueChangedEventArgs)
 
@@ -363,6 +364,7 @@ Public Class ShortStackResourceViewModel
                 m_Manual = True
                 Try
                     ObjectName.Value = CStr(e.NewValue)
+                    ModelResource.Name = CStr(e.NewValue)
                 Finally
                     m_Manual = False
                 End Try
