@@ -93,6 +93,17 @@ Public Class GfxWizardTrendTests
             End Sub)
     End Sub
 
+    <Fact>
+    Public Sub BackupToDeviceThenImportFromDeviceBringsTheProjectBack()
+        WithController1(
+            Sub(main, app)
+                Dim added = app.ProjectManager.Project.ResourceManager.CreateNextResource(GetType(BacnetAnalogValueResource))
+                app.DevicePlatform.ExportProjectToDevice(app.ProjectManager.Project, False) ' Backup To Device, answered Yes
+                Dim back = app.DevicePlatform.ImportProjectFromDevice() ' Import From Device
+                Assert.Equal(added.Name, back.ResourceManager.GetResources(GetType(BacnetAnalogValueResource), True).Single().Name)
+            End Sub)
+    End Sub
+
     ''' <summary>
     ''' GFX's main window with a new project, connected (as in tests/Devices/BacnetAXConnectionTests) to the BCP stand-in's
     ''' Controller1, so that the window has its BACnet device platform.

@@ -11,7 +11,8 @@ Imports Braretix.Plugin
 ''' GFX on the stand-ins' ShortStack controller (Controller2), over LNS and over LonWorks AX: a network variable added in the
 ''' resource tree, opened with Configure... in the Resources Viewer's network variables, renamed in its details' Name field and given a value, is accepted
 ''' by OK (which writes its configuration properties to the device) and kept in the project saved to the device and opened
-''' again; the save writes the toolbox reference information to the device too.
+''' again; the save writes the toolbox reference information to the device too. A project backed up to the device comes back
+''' by Import From Device.
 ''' </summary>
 Public Class ShortStackResourceTreeTests
 
@@ -41,6 +42,17 @@ Public Class ShortStackResourceTreeTests
         Finally
             standIn.Kill()
         End Try
+    End Sub
+
+    <Fact>
+    Public Sub BackupToDeviceThenImportFromDeviceBringsTheProjectBack()
+        GfxLonBuildTests.WithGfxOn("Controller2", Nothing,
+            Sub(app, main, dialogs)
+                Dim added = app.ProjectManager.Project.ResourceManager.CreateNextResource(GetType(ShortStackNetworkVariableInputResource))
+                app.DevicePlatform.ExportProjectToDevice(app.ProjectManager.Project, False) ' Backup To Device, answered Yes
+                Dim back = app.DevicePlatform.ImportProjectFromDevice() ' Import From Device
+                Assert.Equal(added.Name, back.ResourceManager.GetResources(GetType(ShortStackNetworkVariableInputResource), True).Single().Name)
+            End Sub)
     End Sub
 
     Private Shared Sub AddRenameAndSave(connection As Func(Of IDirectConnectionHandler))
