@@ -9,9 +9,10 @@ Imports Braretix.Plugin
 
 ''' <summary>
 ''' GFX on the stand-ins' ShortStack controller (Controller2), over LNS and over LonWorks AX: a network variable added in the
-''' resource tree, opened with Configure... in the Resources Viewer's network variables, renamed and given a value, is accepted
+''' resource tree, opened with Configure... in the Resources Viewer's network variables, renamed in its details' Name field and given a value, is accepted
 ''' by OK (which writes its configuration properties to the device) and kept in the project saved to the device and opened
-''' again; the save writes the toolbox reference information to the device too.
+''' again; the save writes the toolbox reference information to the device too. A project backed up to the device comes back
+''' by Import From Device.
 ''' </summary>
 Public Class ShortStackResourceTreeTests
 
@@ -43,6 +44,17 @@ Public Class ShortStackResourceTreeTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub BackupToDeviceThenImportFromDeviceBringsTheProjectBack()
+        GfxLonBuildTests.WithGfxOn("Controller2", Nothing,
+            Sub(app, main, dialogs)
+                Dim added = app.ProjectManager.Project.ResourceManager.CreateNextResource(GetType(ShortStackNetworkVariableInputResource))
+                app.DevicePlatform.ExportProjectToDevice(app.ProjectManager.Project, False) ' Backup To Device, answered Yes
+                Dim back = app.DevicePlatform.ImportProjectFromDevice() ' Import From Device
+                Assert.Equal(added.Name, back.ResourceManager.GetResources(GetType(ShortStackNetworkVariableInputResource), True).Single().Name)
+            End Sub)
+    End Sub
+
     Private Shared Sub AddRenameAndSave(connection As Func(Of IDirectConnectionHandler))
         GfxLonBuildTests.WithGfxOn("Controller2", connection,
             Sub(app, main, dialogs)
@@ -58,8 +70,9 @@ Public Class ShortStackResourceTreeTests
                             Dim group = AllObjects(tree.TreeManager.DisplayableObjects).OfType(Of DisplayableResourceGroup)().Single(Function(g) g.ResourceType Is GetType(ShortStackNetworkVariableInputResource))
                             group.Actions.GetActionByKey("Add").InvokeAction(group)
                             Application.DoEvents()
-                            Dim added = CType(AllObjects(group.DisplayableObjects).OfType(Of IDisplayableResource)().Single().Resource, ShortStackNetworkVariableInputResource)
-                            added.Name = "SupplyTemp"
+                            Dim node = AllObjects(group.DisplayableObjects).OfType(Of DisplayableResource)().Single()
+                            Dim added = CType(node.Resource, ShortStackNetworkVariableInputResource)
+                            CType(node.Container, Braretix.Gpl.Model.Configuration.Common.ViewModel.ComponentViewModel).Name.Value = "SupplyTemp" ' its details' Name field
                             added.CovPeriod.Value = 30
                             CType(tree.Controls.Find("btnOK", True).Single(), Button).PerformClick()
                             Application.DoEvents()
