@@ -158,7 +158,9 @@ Public Enum ResourceMode
     ''' <summary>
     ''' Modes the IP resources name. No file settles their values: each takes its own multiple of
     ''' 2 ^ 11, so none sets a bit of the modes above. The Modbus RS-485 network's and device's modes
-    ''' (FileSystemClient, AllModes) let them stay in the project unused, as the user adds them in the tree.
+    ''' (FileSystemClient, AllModes) and the light/sunblind module's (Optional) let them stay in the project
+    ''' unused, as the user adds them in the tree; the ComSensor, Multi Sensor and sunblind output objects'
+    ''' modes (CanBoth, DeltaResource, OutputPhysical) let their owners create them inactive.
     ''' </summary>
     Advanced                        = 1 * 2 ^ 11 Or InactiveAllowed
     AlarmingClient                  = 2 * 2 ^ 11
@@ -168,11 +170,11 @@ Public Enum ResourceMode
     Application                     = 6 * 2 ^ 11
     BACnetIP                        = 7 * 2 ^ 11
     CanBeReadonlyInBlockEditor      = 8 * 2 ^ 11
-    CanBoth                         = 9 * 2 ^ 11
+    CanBoth                         = 9 * 2 ^ 11 Or InactiveAllowed
     Configurable                    = 10 * 2 ^ 11
     ConfigurationGroupOnly          = 11 * 2 ^ 11
     ConfigurationOnly               = 12 * 2 ^ 11
-    DeltaResource                   = 13 * 2 ^ 11
+    DeltaResource                   = 13 * 2 ^ 11 Or InactiveAllowed
     Deployment                      = 14 * 2 ^ 11
     Editable                        = 15 * 2 ^ 11
     Edition                         = 16 * 2 ^ 11
@@ -198,9 +200,9 @@ Public Enum ResourceMode
     NotModifiable                   = 34 * 2 ^ 11
     OnDevice                        = 35 * 2 ^ 11
     OnNetwork                       = 36 * 2 ^ 11
-    [Optional]                      = 37 * 2 ^ 11
+    [Optional]                      = 37 * 2 ^ 11 Or InactiveAllowed
     OutputExposed                   = 38 * 2 ^ 11
-    OutputPhysical                  = 39 * 2 ^ 11
+    OutputPhysical                  = 39 * 2 ^ 11 Or InactiveAllowed
     Programmed_Invisible            = 40 * 2 ^ 11
     ProjectWithShapeOnly            = 41 * 2 ^ 11
     [Public]                        = 42 * 2 ^ 11
