@@ -119,6 +119,20 @@ Namespace Controls
             ' The HDC must be released before the Graphics object is used again.
             e.Graphics.ReleaseHdc(hdc)
 
+            ' Mono's RichTextBox does not answer EM_FORMATRANGE (0): the text that fits the margins is drawn here, on
+            ' Mono's printer page (no visible bounds) at margins given in points, the unit it places text in there.
+            If pos.ToInt32() <= m_CurrentCharacter Then
+                Dim area As RectangleF = e.MarginBounds
+                If e.Graphics.VisibleClipBounds.IsEmpty Then
+                    e.Graphics.PageUnit = GraphicsUnit.Point
+                    area = New RectangleF(area.X * 0.72F, area.Y * 0.72F, area.Width * 0.72F, area.Height * 0.72F)
+                End If
+                Dim fitted, lines As Integer, whole As New StringFormat(StringFormatFlags.LineLimit)
+                e.Graphics.MeasureString(m_TextBox.Text.Substring(m_CurrentCharacter), m_TextBox.Font, area.Size, whole, fitted, lines)
+                e.Graphics.DrawString(m_TextBox.Text.Substring(m_CurrentCharacter, fitted), m_TextBox.Font, Brushes.Black, area, whole)
+                pos = New IntPtr(m_CurrentCharacter + fitted)
+            End If
+
             'Next page
             m_CurrentCharacter = pos.ToInt32()
 
