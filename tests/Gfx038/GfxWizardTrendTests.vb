@@ -54,6 +54,28 @@ Public Class GfxWizardTrendTests
     End Sub
 
     <Fact>
+    Public Sub ALiveTrendLogsValueAxisShowsTheValuesItReceives()
+        WithController1(
+            Sub(main, app)
+                Dim block As New Shapes.Blocks.LiveTrendLog() With {.LogInterval = 201}
+                CType(app.ProjectManager.Project.Documents(0), DrawingDocument).Shapes.Add(block)
+                app.UIPlatform.GetType().GetMethod("OnViewLiveTrendLog", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(app.UIPlatform, {Nothing, block})
+                Dim trendLog = Application.OpenForms.OfType(Of Forms.TrendLogView)().Single()
+                Dim axis = trendLog.TrendLogManager.VerticalAxis(0)
+                For Each value In {20.0, 30.0, 10.0}
+                    Threading.Thread.Sleep(250) ' past the block's log interval
+                    block.UpdateDebugValue(CType(block.InputPorts(0), Shapes.Blocks.IInputPort), value) ' as the debugger hands it on
+                    Application.DoEvents()
+                Next
+                Assert.Equal(3, trendLog.TrendLogManager.Series(0).Count)
+                ' Each value is drawn within the chart's plot area.
+                Dim bounds = trendLog.TrendLogManager.TargetBounds
+                Assert.All({20.0F, 30.0F, 10.0F}, Sub(v) Assert.InRange(axis.MappingInfo.SourceToTarget(v), bounds.Top, bounds.Bottom))
+                trendLog.Close()
+            End Sub)
+    End Sub
+
+    <Fact>
     Public Sub AfterAReconnectTheResourcesViewerShowsTheNewProjectsResources()
         WithController1(
             Sub(main, app)

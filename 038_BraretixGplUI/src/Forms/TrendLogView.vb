@@ -52,6 +52,10 @@ Public Class TrendLogView
   End Sub
 
   Protected Overrides Sub PostInitialization()
+    ' The value axis follows the live values (its first window, -100 to 0, would hide them), as the PID
+    ' monitoring window's does; set after the chart's saved settings are loaded, so settings saved with Auto
+    ' Range off do not hide them again.
+    TrendLogManager.AutoRange = True
   End Sub
 
   Private Sub BuildDateTimeChart()
