@@ -1,7 +1,7 @@
 ' Stand-in for an IP2 controller's REST API, which can't be had here: the controller's own identity (what its
 ' platform service reports) and its sign-in, the folder that holds the files of its GFX service, and its resources:
-' what is written to a URI is kept and answered back, GFX's configurations (each key with the URIs it wrote) are
-' read back with what those URIs hold now, batches run their requests, the program takes the state asked of it, and
+' what is written to a URI is kept and answered back, GFX's configurations (each key with the URIs it wrote, transient
+' or not) are read back with what those URIs hold now, batches run their requests, the program takes the state asked of it, and
 ' BACnet property reads are answered from the objects kept.
 Imports Newtonsoft.Json.Linq
 
@@ -67,7 +67,7 @@ Public Class IP2StandInDevice
                     For Each key As String In If(body?("keys")?.Values(Of String)(), m_Configurations.Keys.ToList()) ' no keys: all of them
                         If m_Configurations.ContainsKey(key) Then
                             configurations(key) = New JObject(New JProperty("key", key), New JProperty("references", New JArray(
-                                m_Configurations(key).Select(Function(r) New JObject(New JProperty("url", r("url")), New JProperty("body", If(m_Resources.ContainsKey(ResourcePath(r.Value(Of String)("url"))), m_Resources(ResourcePath(r.Value(Of String)("url"))), New JObject())))))))
+                                m_Configurations(key).Select(AddressOf ReadBack))))
                         End If
                     Next
                     answer = configurations
@@ -174,6 +174,17 @@ Public Class IP2StandInDevice
     ''' <summary>True when the resource kept at uri is an element of the collection at path (one more segment).</summary>
     Private Shared Function IsChild(path As String, uri As String) As Boolean
         Return uri.StartsWith(path & "/", StringComparison.OrdinalIgnoreCase) AndAlso uri.IndexOf("/"c, path.Length + 1) < 0
+    End Function
+
+    ''' <summary>
+    ''' A reference of a configuration as read back: its url, transient when GFX wrote it so, and what its URI holds now.
+    ''' </summary>
+    Private Function ReadBack(reference As JToken) As JObject
+        Dim answer As New JObject(New JProperty("url", reference("url")))
+        If reference.Value(Of Boolean)("transient") Then answer.Add("transient", True)
+        Dim path As String = ResourcePath(reference.Value(Of String)("url"))
+        answer.Add("body", If(m_Resources.ContainsKey(path), m_Resources(path), New JObject()))
+        Return answer
     End Function
 
     ''' <summary>A request's URI as the resources are kept: no /api/rest/vN/ before it, no query after it.</summary>

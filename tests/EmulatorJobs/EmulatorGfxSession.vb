@@ -33,9 +33,14 @@ Public NotInheritable Class EmulatorGfxSession
     Private ReadOnly m_StartersBefore As List(Of Type)
     Private ReadOnly m_Connected As FieldInfo
     Private ReadOnly m_Windows As Object
+    Private ReadOnly m_Registries As List(Of List(Of Tuple(Of Type, Type)))
+    Private ReadOnly m_Registered As List(Of List(Of Tuple(Of Type, Type)))
 
-    ''' <summary>Starts the device (exe beside the tests, with its arguments after the port) and connects GFX to it.</summary>
-    Public Sub New(exe As String, arguments As String)
+    ''' <summary>
+    ''' Starts the device (exe beside the tests, with its arguments after the port) and connects GFX to it, with the plug-ins
+    ''' beside the tests that plugIns matches loaded as GFX loads its Extensions folder.
+    ''' </summary>
+    Public Sub New(exe As String, arguments As String, Optional plugIns As String = Nothing)
         Dim listener As New TcpListener(IPAddress.Loopback, 0)
         listener.Start()
         Port = CType(listener.LocalEndpoint, IPEndPoint).Port
@@ -66,6 +71,9 @@ Public NotInheritable Class EmulatorGfxSession
         m_Connected.SetValue(runtime, Nothing) ' only this session's window hears of the connection
         m_Handler = New RestConnectionHandler()
         Main = New Forms.Main()
+        Const Flags As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Static
+        m_Registries = {GetType(Gpl.Model.Platforms.Platform), GetType(Gpl.UI.UIPlatforms.UIPlatform)}.Select(Function(t) CType(t.GetField("_RegisteredExtensionTypes", Flags).GetValue(Nothing), List(Of Tuple(Of Type, Type)))).ToList()
+        m_Registered = m_Registries.Select(Function(r) r.ToList()).ToList()
         AddHandler m_Guard.Tick, Sub()
                                      For Each dialog In Application.OpenForms.OfType(Of Form)().Where(Function(f) f.Modal).ToList()
                                          Dialogs.Add(dialog.Text)
@@ -75,6 +83,13 @@ Public NotInheritable Class EmulatorGfxSession
         m_Guard.Start()
         Main.Show()
         Application.DoEvents()
+        If plugIns IsNot Nothing Then
+            ' Other tests register these plug-ins too: here only the extension manager's loading registers them for IP2.
+            m_Registries(0).RemoveAll(Function(e) e.Item1 Is GetType(Gpl.Model.Platforms.IP2.IP2Platform))
+            m_Registries(1).RemoveAll(Function(e) e.Item1 Is GetType(Gpl.UI.UIPlatforms.IP2.IP2UIPlatform))
+            CType(GetType(Forms.Main).GetField("m_MainUI", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(Main), GplApplication).ApplicationExtensionManager.RegisterExtensionsFromFolder(ProgramRun.Beside(""), plugIns)
+            Gpl.Model.Platforms.IP2.IP2DeviceTemplateManager.Instance.ReloadTemplates()
+        End If
         For Each entry In {({"txtAddress", "127.0.0.1"}), ({"txtPort", Port.ToString()}), ({"txtUsername", "admin"}), ({"txtPassword", "admin"})}
             m_Handler.Controls.Find(entry(0), True).Single().Text = entry(1)
         Next
@@ -112,6 +127,10 @@ Public NotInheritable Class EmulatorGfxSession
         Finally
             m_StarterTypes.Clear()
             m_StarterTypes.AddRange(m_StartersBefore)
+            For i = 0 To m_Registries.Count - 1
+                m_Registries(i).Clear()
+                m_Registries(i).AddRange(m_Registered(i))
+            Next
             m_Connected.SetValue(runtime, m_Windows)
             GetType(ApplicationRuntimeManager).GetField("m_PluginStarter", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(runtime, Nothing)
             m_Device.Kill()

@@ -15,7 +15,8 @@ Namespace IP2
         Private m_Panel As UltraStatusPanel
 
         Public Sub New()
-            Me.AutoSize = True
+            ' Sized by its status panel, which takes the width its text needs.
+            Me.AutoSize = False
             Me.BackColor = Color.Transparent
             UpdateStatus()
         End Sub
@@ -56,6 +57,7 @@ Namespace IP2
                 If m_Panel IsNot Nothing Then
                     m_Panel.Style = PanelStyle.ControlContainer
                     m_Panel.Control = Me
+                    m_Panel.Width = Me.PreferredWidth
                 End If
             End Set
         End Property
@@ -90,6 +92,7 @@ Namespace IP2
                 Case Else
                     Me.Text = "Device changes not checked"
             End Select
+            If m_Panel IsNot Nothing Then m_Panel.Width = Me.PreferredWidth
         End Sub
 
     End Class

@@ -82,7 +82,7 @@ Namespace Configuration.IP2.SmartSense
         End Property
 
         ''' <inheritdoc/>
-        <ValueRepresentationAttribute(ValueRepresentation.Text)>
+        <ValueRepresentationAttribute(ValueRepresentation.AsString)>
         Public Overrides ReadOnly Property ModelType As GenericProperty(Of SmartSenseModelType)
             Get
                 Return MyBase.ModelType
