@@ -46,6 +46,8 @@ Public Class SchedulerConnectionTests
         ' The device picker the connection opens is cancelled, as by a user who picks no device.
         Dim picker As New System.Windows.Forms.Timer With {.Interval = 200}
         AddHandler picker.Tick, Sub() System.Windows.Forms.Application.OpenForms.OfType(Of Braretix.Scheduler.Utils.SelectDeviceMultiple)().ToList().ForEach(Sub(f) f.Close())
+        Dim starterTypes = CType(GetType(PluginStartupManager).GetField("m_StarterTypes", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).GetValue(Nothing), List(Of Type))
+        Dim startersBefore = starterTypes.ToList()
         Try
             Using form As New Braretix.Scheduler.Main()
                 form.Show()
@@ -63,6 +65,8 @@ Public Class SchedulerConnectionTests
             Assert.False(runtime.PluginStarter.ConnectionContext.Server.IsOpen)
         Finally
             Braretix.Scheduler.SchedulerApplication.Instance?.Dispose()
+            starterTypes.Clear()
+            starterTypes.AddRange(startersBefore)
             standIn.Kill()
         End Try
     End Sub
