@@ -52,3 +52,20 @@ Public Module DisplayableObjects
         Next
     End Function
 End Module
+
+''' <summary>The BCP stand-in (stubs/BcpServer) on a free local port.</summary>
+Public Module BcpStandInRun
+    ''' <summary>Starts it with a station file (a bare name stands beside it; none: its own station) and waits for its first line.</summary>
+    Public Function StartBcpStandIn(ByRef port As Integer, Optional stationFile As String = Nothing) As Process
+        Dim listener As New System.Net.Sockets.TcpListener(System.Net.IPAddress.Loopback, 0)
+        listener.Start()
+        port = CType(listener.LocalEndpoint, System.Net.IPEndPoint).Port
+        listener.Stop()
+        Dim folder As String = Path.GetFullPath(Path.Combine(ProgramRun.Beside(""), "..", "..", "..", "stubs", "BcpServer", "bin", "Debug"))
+        Dim arguments As String = String.Format("""{0}"" --port {1}", Path.Combine(folder, "BcpServer.exe"), port)
+        If stationFile IsNot Nothing Then arguments &= String.Format(" --station ""{0}""", Path.Combine(folder, stationFile))
+        Dim standIn = Process.Start(New ProcessStartInfo("mono", arguments) With {.UseShellExecute = False, .RedirectStandardOutput = True})
+        standIn.StandardOutput.ReadLine()
+        Return standIn
+    End Function
+End Module

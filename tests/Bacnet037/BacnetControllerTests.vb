@@ -129,13 +129,8 @@ Public Class BacnetControllerTests
     ''' a window the program opens (a dialog, a message) is closed and its title handed to the action.
     ''' </summary>
     Private Shared Sub WithGfxOnController1(action As Action(Of GplApplication, List(Of String)))
-        Dim listener As New TcpListener(IPAddress.Loopback, 0)
-        listener.Start()
-        Dim port As Integer = CType(listener.LocalEndpoint, IPEndPoint).Port
-        listener.Stop()
-        Dim exe As String = Path.GetFullPath(Path.Combine(ProgramRun.Beside(""), "..", "..", "..", "stubs", "BcpServer", "bin", "Debug", "BcpServer.exe"))
-        Dim standIn = Process.Start(New ProcessStartInfo("mono", """" & exe & """ --port " & port) With {.UseShellExecute = False, .RedirectStandardOutput = True})
-        standIn.StandardOutput.ReadLine()
+        Dim port As Integer
+        Dim standIn = StartBcpStandIn(port)
         Dim runtime = GplApplicationRuntimeManager.Instance
         Dim starterTypes = CType(GetType(PluginStartupManager).GetField("m_StarterTypes", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing), List(Of Type))
         Dim startersBefore = starterTypes.ToList()

@@ -71,10 +71,7 @@ Public Class StationAnswerTests
 
     ''' <summary>The stand-in serving its sample station, changed by editStation when given, on a free port.</summary>
     Private Shared Sub WithStandIn(editStation As Action(Of XDocument), action As Action(Of Integer))
-        Dim listener As New TcpListener(IPAddress.Loopback, 0)
-        listener.Start()
-        Dim port As Integer = CType(listener.LocalEndpoint, IPEndPoint).Port
-        listener.Stop()
+        Dim port As Integer
         Dim folder = Path.GetFullPath(Path.Combine(ProgramRun.Beside(""), "..", "..", "..", "stubs", "BcpServer", "bin", "Debug"))
         Using temp As New TempFolder()
             Dim stationFile = Path.Combine(folder, "BcpStandIn.xml")
@@ -84,8 +81,7 @@ Public Class StationAnswerTests
                 stationFile = Path.Combine(temp.Path, "station.xml")
                 station.Save(stationFile)
             End If
-            Dim standIn = Process.Start(New ProcessStartInfo("mono", String.Format("""{0}"" --port {1} --station ""{2}""", Path.Combine(folder, "BcpServer.exe"), port, stationFile)) With {.UseShellExecute = False, .RedirectStandardOutput = True})
-            standIn.StandardOutput.ReadLine()
+            Dim standIn = StartBcpStandIn(port, stationFile)
             Try
                 action(port)
             Finally

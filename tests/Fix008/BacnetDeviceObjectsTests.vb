@@ -14,15 +14,8 @@ Public Class BacnetDeviceObjectsTests
     Private ReadOnly m_Server As New BacnetObjectServer()
 
     Public Sub New()
-        Dim listener As New TcpListener(IPAddress.Loopback, 0)
-        listener.Start()
-        Dim port As Integer = CType(listener.LocalEndpoint, IPEndPoint).Port
-        listener.Stop()
-
-        Dim exe As String = Path.GetFullPath(Path.Combine(ProgramRun.Beside(""), "..", "..", "..", "stubs", "BcpServer", "bin", "Debug", "BcpServer.exe"))
-        Dim info As New ProcessStartInfo("mono", """" & exe & """ --port " & port) With {.UseShellExecute = False, .RedirectStandardOutput = True}
-        m_StandIn = Process.Start(info)
-        m_StandIn.StandardOutput.ReadLine()
+        Dim port As Integer
+        m_StandIn = StartBcpStandIn(port)
 
         m_Server.AutoLoadNetworkTree = True
         Try

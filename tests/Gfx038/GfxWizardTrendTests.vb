@@ -131,13 +131,8 @@ Public Class GfxWizardTrendTests
     ''' Controller1, so that the window has its BACnet device platform.
     ''' </summary>
     Private Shared Sub WithController1(action As Action(Of Form, GplApplication))
-        Dim listener As New TcpListener(IPAddress.Loopback, 0)
-        listener.Start()
-        Dim port As Integer = CType(listener.LocalEndpoint, IPEndPoint).Port
-        listener.Stop()
-        Dim exe As String = Path.GetFullPath(Path.Combine(ProgramRun.Beside(""), "..", "..", "..", "stubs", "BcpServer", "bin", "Debug", "BcpServer.exe"))
-        Dim standIn = Process.Start(New ProcessStartInfo("mono", """" & exe & """ --port " & port) With {.UseShellExecute = False, .RedirectStandardOutput = True})
-        standIn.StandardOutput.ReadLine()
+        Dim port As Integer
+        Dim standIn = StartBcpStandIn(port)
         Dim runtime = GplApplicationRuntimeManager.Instance
         Dim server As IObjectServer = Nothing
         Dim starterTypes = CType(GetType(PluginStartupManager).GetField("m_StarterTypes", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing), List(Of Type))

@@ -9,13 +9,8 @@ Public Class AXObjectServerTests
 
     <Fact>
     Public Sub TheAccessKeyOfADeviceNamesTheEndPointTheServerOpened()
-        Dim listener As New TcpListener(IPAddress.Loopback, 0)
-        listener.Start()
-        Dim port As Integer = CType(listener.LocalEndpoint, IPEndPoint).Port
-        listener.Stop()
-        Dim folder As String = Path.GetFullPath(Path.Combine(ProgramRun.Beside(""), "..", "..", "..", "stubs", "BcpServer", "bin", "Debug"))
-        Dim standIn = Process.Start(New ProcessStartInfo("mono", String.Format("""{0}"" --port {1} --station ""{2}""", Path.Combine(folder, "BcpServer.exe"), port, Path.Combine(folder, "LonStandIn.xml"))) With {.UseShellExecute = False, .RedirectStandardOutput = True})
-        standIn.StandardOutput.ReadLine()
+        Dim port As Integer
+        Dim standIn = StartBcpStandIn(port, "LonStandIn.xml")
         Try
             Dim server As New Braretix.Network.Data.Lon.AX.AXObjectServer() With {.AutoLoadNetworkTree = True}
             server.Open(New IPEndPoint(IPAddress.Loopback, port), "admin", "admin")

@@ -23,13 +23,8 @@ Public Class ShortStackResourceTreeTests
 
     <Fact>
     Public Sub ANetworkVariableAddedInTheTreeIsKeptOverLonWorksAX()
-        Dim listener As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
-        listener.Start()
-        Dim port As Integer = CType(listener.LocalEndpoint, Net.IPEndPoint).Port
-        listener.Stop()
-        Dim folder As String = Path.GetFullPath(Path.Combine(ProgramRun.Beside(""), "..", "..", "..", "stubs", "BcpServer", "bin", "Debug"))
-        Dim standIn = Process.Start(New ProcessStartInfo("mono", String.Format("""{0}"" --port {1} --station ""{2}""", Path.Combine(folder, "BcpServer.exe"), port, Path.Combine(folder, "LonStandIn.xml"))) With {.UseShellExecute = False, .RedirectStandardOutput = True})
-        standIn.StandardOutput.ReadLine()
+        Dim port As Integer
+        Dim standIn = StartBcpStandIn(port, "LonStandIn.xml")
         Try
             AddRenameAndSave(Function()
                                  Dim handler As New LonAXConnectionHandler()

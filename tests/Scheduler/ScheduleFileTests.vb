@@ -15,13 +15,8 @@ Public Class ScheduleFileTests
 
     <Fact>
     Public Sub ScheduleFileEditedAndSavedReadsBackEqual()
-        Dim listener As New TcpListener(IPAddress.Loopback, 0)
-        listener.Start()
-        Dim port As Integer = CType(listener.LocalEndpoint, IPEndPoint).Port
-        listener.Stop()
-        Dim exe As String = Path.GetFullPath(Path.Combine(ProgramRun.Beside(""), "..", "..", "..", "stubs", "BcpServer", "bin", "Debug", "BcpServer.exe"))
-        Dim standIn = Process.Start(New ProcessStartInfo("mono", """" & exe & """ --port " & port) With {.UseShellExecute = False, .RedirectStandardOutput = True})
-        standIn.StandardOutput.ReadLine()
+        Dim port As Integer
+        Dim standIn = StartBcpStandIn(port)
         Dim server As New BacnetObjectServer() With {.AutoLoadNetworkTree = True}
         Try
             server.Open(New IPEndPoint(IPAddress.Loopback, port), "admin", "admin")

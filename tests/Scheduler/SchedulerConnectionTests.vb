@@ -11,13 +11,8 @@ Public Class SchedulerConnectionTests
 
     <Fact>
     Public Sub DirectConnectionLogsInAndLoadsTheNetworkTree()
-        Dim listener As New TcpListener(IPAddress.Loopback, 0)
-        listener.Start()
-        Dim port As Integer = CType(listener.LocalEndpoint, IPEndPoint).Port
-        listener.Stop()
-        Dim exe As String = Path.GetFullPath(Path.Combine(ProgramRun.Beside(""), "..", "..", "..", "stubs", "BcpServer", "bin", "Debug", "BcpServer.exe"))
-        Dim standIn = Process.Start(New ProcessStartInfo("mono", """" & exe & """ --port " & port) With {.UseShellExecute = False, .RedirectStandardOutput = True})
-        standIn.StandardOutput.ReadLine()
+        Dim port As Integer
+        Dim standIn = StartBcpStandIn(port)
         Try
             ' As BacnetAXConnectionHandler.Connect builds them; no tunnels in direct connection mode.
             Dim settings As New Dictionary(Of String, String) From {
@@ -34,13 +29,8 @@ Public Class SchedulerConnectionTests
 
     <Fact>
     Public Sub ExitClosesTheServerConnection()
-        Dim listener As New TcpListener(IPAddress.Loopback, 0)
-        listener.Start()
-        Dim port As Integer = CType(listener.LocalEndpoint, IPEndPoint).Port
-        listener.Stop()
-        Dim exe As String = Path.GetFullPath(Path.Combine(ProgramRun.Beside(""), "..", "..", "..", "stubs", "BcpServer", "bin", "Debug", "BcpServer.exe"))
-        Dim standIn = Process.Start(New ProcessStartInfo("mono", """" & exe & """ --port " & port) With {.UseShellExecute = False, .RedirectStandardOutput = True})
-        standIn.StandardOutput.ReadLine()
+        Dim port As Integer
+        Dim standIn = StartBcpStandIn(port)
         Braretix.Scheduler.SchedulerApplicationRuntimeManager.InitializeDll(New String() {}, True)
         Dim runtime = Braretix.Scheduler.SchedulerApplicationRuntimeManager.Instance
         ' The device picker the connection opens is cancelled, as by a user who picks no device.

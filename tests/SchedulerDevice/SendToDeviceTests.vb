@@ -13,13 +13,8 @@ Public Class SendToDeviceTests
 
     <Fact>
     Public Sub EffectivePeriodAndCalendarEntrySentToTheControllerAreReadBack()
-        Dim listener As New TcpListener(IPAddress.Loopback, 0)
-        listener.Start()
-        Dim port As Integer = CType(listener.LocalEndpoint, IPEndPoint).Port
-        listener.Stop()
-        Dim exe As String = Path.GetFullPath(Path.Combine(ProgramRun.Beside(""), "..", "..", "..", "stubs", "BcpServer", "bin", "Debug", "BcpServer.exe"))
-        Dim standIn = Process.Start(New ProcessStartInfo("mono", """" & exe & """ --port " & port) With {.UseShellExecute = False, .RedirectStandardOutput = True})
-        standIn.StandardOutput.ReadLine()
+        Dim port As Integer
+        Dim standIn = StartBcpStandIn(port)
         Braretix.Scheduler.SchedulerApplicationRuntimeManager.InitializeDll(New String() {}, True)
         Try
             Using server As New BacnetObjectServer() With {.AutoLoadNetworkTree = True}, form As New Braretix.Scheduler.Main()
