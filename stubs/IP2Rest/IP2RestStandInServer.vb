@@ -2,7 +2,8 @@
 ' what GFX asks when it connects (019 ObjectServerCreator, 009's REST v2 services, 034's IP2Platform and RestGfxService):
 ' the API versions (open to all), then, with the controller's HTTP basic credentials only (401 otherwise), the v1 sign-in
 ' (info), the v2 platform service (whole, by $select, or one field), the installed packages (none) and the GFX service's
-' files read from and written to the files folder; every other request goes to the controller's resources (IP2StandInDevice.Execute).
+' files read from and written to the files folder, and a file posted to a resource (kept and read back); every other request
+' goes to the controller's resources (IP2StandInDevice.Execute).
 Imports System.Net
 Imports Newtonsoft.Json.Linq
 
@@ -12,6 +13,8 @@ Public Class IP2RestStandInServer
 
     Private ReadOnly m_Device As IP2StandInDevice
     Private ReadOnly m_Listener As New HttpListener()
+    ''' <summary>Files posted to the controller's resources (a SmartVue common's store), by path, answered back to a GET.</summary>
+    Private ReadOnly m_Stores As New Dictionary(Of String, Byte())
 
     Public Sub New(device As IP2StandInDevice, port As Integer)
         m_Device = device
@@ -63,8 +66,13 @@ Public Class IP2RestStandInServer
         Select Case True
             Case request.HttpMethod = "POST" AndAlso path.StartsWith("v2/services/gfx/files/")
                 WriteFile(request, IO.Path.Combine(m_Device.FilesFolder, path.Substring("v2/services/gfx/files/".Length).TrimStart("/"c).Replace("//", "/")))
+            Case request.HttpMethod = "POST" AndAlso If(request.ContentType, "").StartsWith("multipart/form-data")
+                m_Stores(path) = ReadFormFile(request)
             Case request.HttpMethod <> "GET"
                 Answer(request, response, path)
+            Case m_Stores.ContainsKey(path)
+                response.ContentType = "application/octet-stream"
+                response.OutputStream.Write(m_Stores(path), 0, m_Stores(path).Length)
             Case path = "v1/info"
                 response.StatusCode = HttpStatusCode.NoContent ' signed in
             Case path = "v2/services/platform"
@@ -95,6 +103,13 @@ Public Class IP2RestStandInServer
 
     ''' <summary>A file GFX uploads (multipart form, one part): its bytes are written to the file, folders made as needed.</summary>
     Private Shared Sub WriteFile(request As HttpListenerRequest, file As String)
+        Dim data As Byte() = ReadFormFile(request)
+        IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(file))
+        IO.File.WriteAllBytes(file, data)
+    End Sub
+
+    ''' <summary>The bytes of the one file part of a posted multipart form.</summary>
+    Private Shared Function ReadFormFile(request As HttpListenerRequest) As Byte()
         Dim latin1 As Text.Encoding = Text.Encoding.GetEncoding(28591) ' one char a byte
         Dim body As String
         Using reader As New IO.StreamReader(request.InputStream, latin1)
@@ -102,10 +117,8 @@ Public Class IP2RestStandInServer
         End Using
         Dim boundary As String = "--" & request.ContentType.Substring(request.ContentType.IndexOf("boundary=") + "boundary=".Length).Trim(""""c)
         Dim start As Integer = body.IndexOf(vbCrLf & vbCrLf, body.IndexOf(boundary)) + 4
-        Dim data As Byte() = latin1.GetBytes(body.Substring(start, body.IndexOf(vbCrLf & boundary, start) - start))
-        IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(file))
-        IO.File.WriteAllBytes(file, data)
-    End Sub
+        Return latin1.GetBytes(body.Substring(start, body.IndexOf(vbCrLf & boundary, start) - start))
+    End Function
 
     ''' <summary>A request on the controller's resources: its JSON body in, the status and JSON answer out.</summary>
     Private Sub Answer(request As HttpListenerRequest, response As HttpListenerResponse, path As String)

@@ -94,6 +94,13 @@ Namespace Configuration.IP2
             m_Bindings.Refresh(InDeserializationProcess, GetModuleResource() IsNot Nothing)
         End Sub
 
+        ''' <summary>
+        ''' Sets up both bindings again, once its output has a module (which supplies their URI parameters).
+        ''' </summary>
+        Friend Sub RefreshBindings()
+            m_Bindings.Refresh(InDeserializationProcess, GetModuleResource() IsNot Nothing)
+        End Sub
+
         Public Overrides Sub Delete()
             BindingManager.UnregisterBindings()
             MyBase.Delete()

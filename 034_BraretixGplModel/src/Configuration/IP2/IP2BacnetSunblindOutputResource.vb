@@ -76,6 +76,16 @@ Namespace Configuration.IP2
             Return ListOf(Me.CreateDeviceConfigurationDeleteRequest())
         End Function
 
+        Protected Overrides Sub NotifyRelationAdded(relation As ResourceRelationship)
+            MyBase.NotifyRelationAdded(relation)
+            ' Its module joins it after its objects: only now can their bindings be set up.
+            If TypeOf relation.FromResource Is BacnetIPLightAndSunblindModuleResource Then
+                For Each objectRelation In GetRelationsAsSource(GetType(IP2BacnetSunblindOutputObjectResource))
+                    CType(objectRelation.ToResource, IP2BacnetSunblindOutputObjectResource).RefreshBindings()
+                Next
+            End If
+        End Sub
+
         ''' <summary>
         ''' Output number relative to the owning module's sunblind output offset; without a module
         ''' the offset is 0.
