@@ -288,9 +288,9 @@ Namespace Configuration.IP
         Protected Overrides Sub InternalSetupResource()
             MyBase.InternalSetupResource()
             ' Indexing assumes at least one root scene with at least one child scene. Only a new
-            ' resource whose first child scene is Welcome gets the unit icon that matches the
-            ' project measurement system, and Save persists it.
-            If IsNew AndAlso SceneManager.RootScenes(0).ChildrenScenes(0).SceneType = SmartVueSceneType.Welcome Then
+            ' resource whose first child scene is the space temperature (as the default scenes have it) gets the unit icon
+            ' that matches the project measurement system, and Save persists it with its scenes.
+            If IsNew AndAlso SceneManager.RootScenes(0).ChildrenScenes(0).SceneType = SmartVueSceneType.DisplaySpaceTemperature Then
                 Dim unit = CType(IIf(ResourceManager.Project.MeasurementSystem = Network.Data.MeasurementSystem.US, SmartVueUnitIcon.DegreesFahrenheit, SmartVueUnitIcon.DegreesCelsius), SmartVueUnit)
                 SceneManager.RootScenes(0).ChildrenScenes(0).UnitIcon.Value = New SmartVueValueHolder(unit)
                 Save()
