@@ -73,7 +73,7 @@ Public Class LnsSendToDeviceTests
                 platform.DataManager.Calendars(0).CalendarEntries.Add(New LonCalendarEntry(New LonDateInfo(#8/1/2027#)))
                 Dim export As String = Path.Combine(folder.Path, "export.xml")
                 platform.WriteDataToXmlFile(export)
-                Dim sent As String = Summary(platform)
+                Dim sent As String = "Unoccupied; 08:00 Occupied; 09:30 Standby; 2027-12-25 10:00 Bypass; 2027-08-01"
                 platform.WriteDataToDatabase(DataCheckResults.NothingChanged)
                 platform.WriteDataToDevice(DataCheckResults.NothingChanged)
                 current.Server.CloseConnection()
