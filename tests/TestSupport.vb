@@ -53,14 +53,20 @@ Public Module DisplayableObjects
     End Function
 End Module
 
-''' <summary>The BCP stand-in (stubs/BcpServer) on a free local port.</summary>
-Public Module BcpStandInRun
-    ''' <summary>Starts it with a station file (a bare name stands beside it; none: its own station) and waits for its first line.</summary>
-    Public Function StartBcpStandIn(ByRef port As Integer, Optional stationFile As String = Nothing) As Process
+''' <summary>Local servers the tests start: a free port for them, and the BCP stand-in (stubs/BcpServer) on one.</summary>
+Public Module LocalServers
+    ''' <summary>A local TCP port no listener holds now.</summary>
+    Public Function FreePort() As Integer
         Dim listener As New System.Net.Sockets.TcpListener(System.Net.IPAddress.Loopback, 0)
         listener.Start()
-        port = CType(listener.LocalEndpoint, System.Net.IPEndPoint).Port
+        Dim port = DirectCast(listener.LocalEndpoint, System.Net.IPEndPoint).Port
         listener.Stop()
+        Return port
+    End Function
+
+    ''' <summary>Starts it with a station file (a bare name stands beside it; none: its own station) and waits for its first line.</summary>
+    Public Function StartBcpStandIn(ByRef port As Integer, Optional stationFile As String = Nothing) As Process
+        port = FreePort()
         Dim folder As String = Path.GetFullPath(Path.Combine(ProgramRun.Beside(""), "..", "..", "..", "stubs", "BcpServer", "bin", "Debug"))
         Dim arguments As String = String.Format("""{0}"" --port {1}", Path.Combine(folder, "BcpServer.exe"), port)
         If stationFile IsNot Nothing Then arguments &= String.Format(" --station ""{0}""", Path.Combine(folder, stationFile))

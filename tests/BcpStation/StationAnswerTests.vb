@@ -1,5 +1,4 @@
 Imports System.Net
-Imports System.Net.Sockets
 Imports System.Xml.Linq
 Imports Braretix.Gpl.Model.Platforms.Bacnet
 Imports Braretix.Network.Data.Bacnet

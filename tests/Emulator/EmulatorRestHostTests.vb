@@ -1,16 +1,7 @@
 Imports System.Net
-Imports System.Net.Sockets
 
 ''' <summary>The device emulator's REST host (016) started through its own Startup on 127.0.0.1.</summary>
 Public Class EmulatorRestHostTests
-
-    Private Shared Function FreePort() As Integer
-        Dim listener As New TcpListener(IPAddress.Loopback, 0)
-        listener.Start()
-        Dim port = DirectCast(listener.LocalEndpoint, IPEndPoint).Port
-        listener.Stop()
-        Return port
-    End Function
 
     ''' <summary>Starts the REST host as RestServer does (WebApp.Start of its Startup class).</summary>
     Private Shared Function StartHost(baseAddress As String) As IDisposable

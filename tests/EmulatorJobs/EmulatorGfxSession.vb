@@ -1,5 +1,4 @@
 Imports System.Net
-Imports System.Net.Sockets
 Imports System.Reflection
 Imports System.Windows.Forms
 Imports Braretix.Gpl.UI
@@ -41,10 +40,7 @@ Public NotInheritable Class EmulatorGfxSession
     ''' beside the tests that plugIns matches loaded as GFX loads its Extensions folder.
     ''' </summary>
     Public Sub New(exe As String, arguments As String, Optional plugIns As String = Nothing)
-        Dim listener As New TcpListener(IPAddress.Loopback, 0)
-        listener.Start()
-        Port = CType(listener.LocalEndpoint, IPEndPoint).Port
-        listener.Stop()
+        Port = FreePort()
         Url = "http://127.0.0.1:" & Port & "/api/rest"
         Dim start As New ProcessStartInfo("mono", """" & ProgramRun.Beside(exe) & """ " & String.Format(arguments, Port)) With {
             .UseShellExecute = False, .RedirectStandardInput = True, .WorkingDirectory = Path.GetDirectoryName(ProgramRun.Beside(exe))}
@@ -104,6 +100,17 @@ Public NotInheritable Class EmulatorGfxSession
         signedIn.Headers(HttpRequestHeader.Authorization) = "Basic " & Convert.ToBase64String(Text.Encoding.ASCII.GetBytes("admin:admin"))
         Return signedIn
     End Function
+
+    ''' <summary>Renames a BACnet object on the device (its path after the REST root) to "Renamed on the controller".</summary>
+    Public Sub RenameOnDevice(objectPath As String)
+        Using signedIn = Client()
+            Dim uri = Url & objectPath
+            Dim value = Newtonsoft.Json.Linq.JObject.Parse(signedIn.DownloadString(uri))
+            value("object-name") = "Renamed on the controller"
+            signedIn.Headers(HttpRequestHeader.ContentType) = "application/json"
+            signedIn.UploadString(uri, "PUT", value.ToString())
+        End Using
+    End Sub
 
     ''' <summary>Runs the window's message loop until the condition holds or the time is up.</summary>
     Public Shared Function WaitFor(condition As Func(Of Boolean), seconds As Integer) As Boolean

@@ -30,13 +30,7 @@ Public Class IP2StandInJobsTests
             Assert.All(same.Results, Sub(r) Assert.Null(r.Change))
 
             ' On the controller, the analog value is renamed.
-            Using client = session.Client()
-                Dim uri = session.Url & "/v2/services/bacnet/local/objects/analog-value/1"
-                Dim value = Newtonsoft.Json.Linq.JObject.Parse(client.DownloadString(uri))
-                value("object-name") = "Renamed on the controller"
-                client.Headers(Net.HttpRequestHeader.ContentType) = "application/json"
-                client.UploadString(uri, "PUT", value.ToString())
-            End Using
+            session.RenameOnDevice("/v2/services/bacnet/local/objects/analog-value/1")
             Dim changed = manager.RequestDetection()
             changed.WaitForCompletion()
             Assert.Null(changed.Error)
@@ -51,13 +45,7 @@ Public Class IP2StandInJobsTests
             session.App.ProjectManager.Project.Documents.OfType(Of DrawingDocument)().First().Shapes.Add(New IP2.IP2BacnetAnalogValue())
             Assert.True(session.App.CompileProject(True, True, True), String.Join(Environment.NewLine, session.Dialogs))
             Assert.True(session.App.SaveProject(), String.Join(Environment.NewLine, session.Dialogs))
-            Using client = session.Client()
-                Dim uri = session.Url & "/v2/services/bacnet/local/objects/analog-value/1"
-                Dim value = Newtonsoft.Json.Linq.JObject.Parse(client.DownloadString(uri))
-                value("object-name") = "Renamed on the controller"
-                client.Headers(Net.HttpRequestHeader.ContentType) = "application/json"
-                client.UploadString(uri, "PUT", value.ToString())
-            End Using
+            session.RenameOnDevice("/v2/services/bacnet/local/objects/analog-value/1")
             ' Connected again (the viewers of the first connection are disposed): the project is read from the controller.
             Dim device = session.App.DevicePlatform.Device
             session.App.ConnectToDevice(Nothing, False, False, False)

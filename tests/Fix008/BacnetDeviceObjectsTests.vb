@@ -1,5 +1,4 @@
 Imports System.Net
-Imports System.Net.Sockets
 Imports Braretix.Network.Data.Bacnet
 
 ''' <summary>

@@ -1,5 +1,3 @@
-Imports System.Net
-Imports System.Net.Sockets
 Imports System.Reflection
 Imports System.Windows.Forms
 Imports Braretix.Gpl.Model

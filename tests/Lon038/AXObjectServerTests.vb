@@ -1,5 +1,4 @@
 Imports System.Net
-Imports System.Net.Sockets
 
 ''' <summary>
 ''' 028's LON AX object server opened on the BCP stand-in's LON station (stubs/BcpServer) as 019's ObjectServerCreator opens it:

@@ -1,5 +1,4 @@
 Imports System.Net
-Imports System.Net.Sockets
 Imports System.Reflection
 Imports System.Windows.Forms
 Imports Braretix.Gpl.Model
@@ -18,10 +17,7 @@ Public Class SmartSenseOnEmulatorTests
     <Fact>
     Public Sub TheBleRoomDeviceResourcesAreConfiguredInTheEmulator()
         Const Flags As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Instance Or BindingFlags.Static
-        Dim listener As New TcpListener(IPAddress.Loopback, 0)
-        listener.Start()
-        Dim port As Integer = CType(listener.LocalEndpoint, IPEndPoint).Port
-        listener.Stop()
+        Dim port As Integer = FreePort()
         Dim exe = ProgramRun.Beside("BraretixEmulatorDeviceRunner.exe")
         Dim emulator = Process.Start(New ProcessStartInfo("mono", """" & exe & """ -m Emulator -a 127.0.0.1 -p " & port) With {.UseShellExecute = False, .RedirectStandardInput = True, .WorkingDirectory = Path.GetDirectoryName(exe)})
         Dim runtime = GplApplicationRuntimeManager.Instance

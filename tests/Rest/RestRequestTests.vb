@@ -1,5 +1,4 @@
 Imports System.Net
-Imports System.Net.Sockets
 Imports System.Threading
 Imports Braretix.Network.Data.Rest.Authentication
 Imports Braretix.Network.Data.Rest.Enumerations
@@ -25,10 +24,7 @@ Public Class RestRequestTests
     Private m_Answer As Action(Of HttpListenerRequest, HttpListenerResponse) = Sub(q, r) r.StatusCode = 200
 
     Public Sub New()
-        Dim probe As New TcpListener(IPAddress.Loopback, 0)
-        probe.Start()
-        Dim port = DirectCast(probe.LocalEndpoint, IPEndPoint).Port
-        probe.Stop()
+        Dim port = FreePort()
         m_BaseUrl = "http://127.0.0.1:" & port & "/api/rest/"
         m_Listener.Prefixes.Add("http://127.0.0.1:" & port & "/")
         m_Listener.Prefixes.Add("http://localhost:" & port & "/")

@@ -1,5 +1,4 @@
 Imports System.Net
-Imports System.Net.Sockets
 Imports System.Windows.Forms
 Imports System.Xml.Linq
 Imports Braretix.Network.Data.Bacnet

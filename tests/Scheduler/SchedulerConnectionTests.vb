@@ -1,5 +1,3 @@
-Imports System.Net
-Imports System.Net.Sockets
 Imports Braretix.Network.Data.Bacnet
 Imports Braretix.Plugin
 

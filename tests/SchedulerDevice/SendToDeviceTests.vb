@@ -1,5 +1,4 @@
 Imports System.Net
-Imports System.Net.Sockets
 Imports System.Windows.Forms
 Imports Braretix.Network.Data.Bacnet
 Imports Braretix.Scheduler.Model.Data.Bacnet

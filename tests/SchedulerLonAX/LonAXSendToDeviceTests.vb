@@ -1,5 +1,3 @@
-Imports System.Net
-Imports System.Net.Sockets
 Imports System.Windows.Forms
 Imports Braretix.Plugin
 Imports Braretix.Scheduler.Model.Data.Lon

@@ -4,7 +4,6 @@ Imports Braretix.Gpl.Model.Configuration.IP2.ChangeDetection
 Imports Braretix.Gpl.Model.Configuration.IP2.MBus
 Imports Braretix.Gpl.Model.Configuration.IP2.Synchronization
 Imports Braretix.Gpl.Model.Shapes.Blocks.IP2.SmartSense
-Imports Newtonsoft.Json.Linq
 
 ''' <summary>
 ''' IP2 change detection (034, with 037's SmartSense analyzers) against the IP2 controller stand-in (stubs/IP2Rest), with the
@@ -32,13 +31,7 @@ Public Class SmartSenseChangeDetectionTests
             writer.UpdateConfiguration()
             Assert.All(Detect(project).Results, Sub(r) Assert.Null(r.Change))
 
-            Using client = session.Client()
-                Dim uri = session.Url & "/v2/services/bacnet/local/objects/smartsense-object/9011"
-                Dim value = JObject.Parse(client.DownloadString(uri))
-                value("object-name") = "Renamed on the controller"
-                client.Headers(Net.HttpRequestHeader.ContentType) = "application/json"
-                client.UploadString(uri, "PUT", value.ToString())
-            End Using
+            session.RenameOnDevice("/v2/services/bacnet/local/objects/smartsense-object/9011")
             Dim detail = Assert.Single(Assert.Single(Detect(project).Results, Function(r) r.Change IsNot Nothing).Change.Details)
             Assert.Equal({"BLE Room Device 1 SpaceTemp", "Renamed on the controller"}, {detail.ProjectValue, detail.DeviceValue})
         End Using

@@ -1,7 +1,6 @@
 Imports Braretix.Gpl.Model
 Imports Braretix.Gpl.Model.Configuration.IP2.ChangeDetection
 Imports Braretix.Gpl.UI.UIPlatforms.IP2
-Imports Newtonsoft.Json.Linq
 
 ''' <summary>
 ''' The IP2 platform's change-detection count (040) in the main window's status bar, connected to the IP2 controller stand-in
@@ -14,13 +13,7 @@ Public Class ChangeDetectionStatusTests
         Using files As New TempFolder(), session As New EmulatorGfxSession(Path.Combine("..", "..", "..", "stubs", "IP2Rest", "bin", "Debug", "IP2Rest.exe"), "--port {0} --files """ & files.Path & """")
             session.App.ProjectManager.Project.Documents.OfType(Of DrawingDocument)().First().Shapes.Add(New Shapes.Blocks.IP2.IP2BacnetAnalogValue())
             Assert.True(session.App.CompileProject(True, True, True), String.Join(Environment.NewLine, session.Dialogs))
-            Using client = session.Client()
-                Dim uri = session.Url & "/v2/services/bacnet/local/objects/analog-value/1"
-                Dim value = JObject.Parse(client.DownloadString(uri))
-                value("object-name") = "Renamed on the controller"
-                client.Headers(Net.HttpRequestHeader.ContentType) = "application/json"
-                client.UploadString(uri, "PUT", value.ToString())
-            End Using
+            session.RenameOnDevice("/v2/services/bacnet/local/objects/analog-value/1")
             IP2ChangeDetectionManager.GetGlobalInstance(session.App.ProjectManager.Project).RequestDetection()
 
             Dim panel = session.App.StatusBar.Panels("Extra1")
