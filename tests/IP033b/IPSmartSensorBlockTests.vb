@@ -6,25 +6,34 @@ Imports Braretix.Gpl.Model.Platforms.IP
 Imports Braretix.Gpl.UI
 Imports Braretix.Network.Data
 
-''' <summary>The SmartSensor group's blocks (033) dropped on an IP sheet: each module creates its objects.</summary>
+''' <summary>The SmartSensor group's blocks (033) dropped on an IP sheet: two of each take their own modules, create their objects and build.</summary>
 Public Class IPSmartSensorBlockTests
 
     <Fact>
-    Public Sub ComSensorAndMultiSensorBlocksLandWithTheirObjects()
+    Public Sub TwoComSensorAndTwoMultiSensorBlocksLandWithTheirObjectsAndBuild()
         Using main As New Forms.Main()
             main.Show()
             Application.DoEvents()
             Dim app = CType(GetType(Forms.Main).GetField("m_MainUI", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(main), GplApplication)
             app.CreateNewProject(False)
-            app.ProjectManager.Project.SetDevicePlatform(New IPPlatform(New DynamicDevice(), Nothing))
-            Dim sheet = app.ProjectManager.Project.Documents.OfType(Of DrawingDocument)().Single()
+            Dim project = app.ProjectManager.Project
+            project.SetDevicePlatform(New IPPlatform(New DynamicDevice(), Nothing))
+            Dim sheet = project.Documents.OfType(Of DrawingDocument)().Single()
 
-            sheet.Shapes.Add(New Shapes.Blocks.IP.IPSmartVueModule()) ' as a drop from the toolbox adds it
-            sheet.Shapes.Add(New Shapes.Blocks.IP.IPMultiSensor())
+            For i = 1 To 2
+                Dim comSensor As New Shapes.Blocks.IP.IPSmartVueModule(), multiSensor As New Shapes.Blocks.IP.IPMultiSensor()
+                sheet.Shapes.Add(comSensor) ' as a drop from the toolbox adds it
+                sheet.Shapes.Add(multiSensor)
+                Shapes.Blocks.Block.CreateLink(CType(comSensor.OutputPorts("SpaceTemp"), Shapes.Blocks.IOutputPort), multiSensor.SensorZoneInput)
+            Next
 
-            Dim resources = app.ProjectManager.Project.ResourceManager
-            Assert.NotEmpty(resources.GetResources(GetType(BacnetIPSmartVueObjectResource), True))
-            Assert.Equal(3, resources.GetResources(GetType(BacnetIPMultiSensorObjectResource), True).Count)
+            Dim resources = project.ResourceManager
+            Assert.Equal({0, 1}, resources.GetResources(GetType(IPSmartVueModuleResource), True).Select(Function(r) r.Index))
+            Assert.Equal({0, 1}, resources.GetResources(GetType(IPMultiSensorResource), True).Select(Function(r) r.Index))
+            Assert.Equal(6, resources.GetResources(GetType(BacnetIPMultiSensorObjectResource), True).Count)
+            Dim compiler = project.DevicePlatform.CreateCompiler()
+            compiler.CompileProject(project)
+            Assert.All(compiler.Output.Errors, Sub(e) Assert.True(e.Severity = Compilation.ErrorSeverity.Warning OrElse e.Severity = Compilation.ErrorSeverity.Message, e.Message))
         End Using
     End Sub
 

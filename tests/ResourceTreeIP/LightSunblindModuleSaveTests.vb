@@ -5,11 +5,11 @@ Imports Braretix.Gpl.Model.Platforms.IP
 Imports Braretix.Gpl.UI
 Imports Braretix.Network.Data
 
-''' <summary>A light/sunblind module added to an IP project (033) through a saved and reopened project file (032).</summary>
+''' <summary>Light/sunblind modules added to an IP project (033), given their addresses, through a saved and reopened project file (032).</summary>
 Public Class LightSunblindModuleSaveTests
 
     <Fact>
-    Public Sub ALightModuleIsInTheReopenedProjectWithItsTypeAndOutput()
+    Public Sub TwoLightModulesAtAddressesZeroAndOneAreValidAndInTheReopenedProject()
         Dim file = Path.Combine(Path.GetTempPath(), "light-module-" & Guid.NewGuid().ToString("N") & ".gfx")
         Try
             Using main As New Forms.Main()
@@ -18,17 +18,26 @@ Public Class LightSunblindModuleSaveTests
                 Dim app = CType(GetType(Forms.Main).GetField("m_MainUI", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(main), GplApplication)
                 app.CreateNewProject(False)
                 app.ProjectManager.Project.SetDevicePlatform(New IPPlatform(New DynamicDevice(), Nothing))
-                ' The tree's Add on Light Sunblind Modules, then the Light Module type chosen.
-                Dim added = CType(app.ProjectManager.Project.ResourceManager.CreateNextResource(GetType(BacnetIPLightAndSunblindModuleResource)), BacnetIPLightAndSunblindModuleResource)
-                added.ModuleIdentifier.Value = 1
+                Dim resources = app.ProjectManager.Project.ResourceManager
+                For address = 0 To 1
+                    ' The tree's Add on Light Sunblind Modules, the Light Module type chosen, then its address, which it now shows.
+                    Dim added = CType(app.ProjectManager.Project.DevicePlatform.CreateResource(GetType(BacnetIPLightAndSunblindModuleResource), resources.GetFirstResourceIndex(GetType(BacnetIPLightAndSunblindModuleResource), True)), BacnetIPLightAndSunblindModuleResource)
+                    resources.AddResourceInfo(added)
+                    added.ModuleIdentifier.Value = 1
+                    Assert.True(CType(added.Number.GetAttribute(GetType(System.ComponentModel.BrowsableAttribute)), System.ComponentModel.BrowsableAttribute).Browsable)
+                    added.Number.Value = address
+                Next
+                Dim modules = Function() app.ProjectManager.Project.ResourceManager.GetResources(GetType(BacnetIPLightAndSunblindModuleResource), True).Cast(Of BacnetIPLightAndSunblindModuleResource)()
+                For Each added In modules()
+                    added.ValidateConfiguration(app.ProjectManager.Project.DevicePlatform) ' as the tree's OK does
+                Next
 
                 app.ProjectManager.Project.SaveToFile(file, True) ' as File > Save > Save To File does
                 app.CloseProject(False)
                 Assert.True(app.ImportProjectFromFile(file, False)) ' File > Import
 
-                Dim resources = app.ProjectManager.Project.ResourceManager
-                Assert.Equal(1, Assert.Single(resources.GetResources(GetType(BacnetIPLightAndSunblindModuleResource), True).Cast(Of BacnetIPLightAndSunblindModuleResource)()).ModuleIdentifier.Value)
-                Assert.Single(resources.GetResources(GetType(BacnetIPLightOutputResource), True))
+                Assert.Equal({"1:0", "1:1"}, modules().Select(Function(m) m.ModuleIdentifier.Value & ":" & m.Number.Value).OrderBy(Function(t) t))
+                Assert.Equal(2, app.ProjectManager.Project.ResourceManager.GetResources(GetType(BacnetIPLightOutputResource), True).Count)
             End Using
         Finally
             IO.File.Delete(file)

@@ -160,11 +160,13 @@ Public Enum ResourceMode
     ''' 2 ^ 11, so none sets a bit of the modes above. The Modbus RS-485 network's and device's modes
     ''' (FileSystemClient, AllModes) and the light/sunblind module's (Optional) let them stay in the project
     ''' unused, as the user adds them in the tree; the ComSensor, Multi Sensor and sunblind output objects'
-    ''' modes (CanBoth, DeltaResource, OutputPhysical) let their owners create them inactive.
+    ''' modes (CanBoth, DeltaResource, OutputPhysical) let their owners create them inactive. All, Include and Exclusive
+    ''' (the ComSensor, Multi Sensor, hardware input, trend log… modes) allow several indexes and resources, so each
+    ''' block takes the next free index.
     ''' </summary>
     Advanced                        = 1 * 2 ^ 11 Or InactiveAllowed
     AlarmingClient                  = 2 * 2 ^ 11
-    All                             = 3 * 2 ^ 11 Or InactiveAllowed
+    All                             = 3 * 2 ^ 11 Or InactiveAllowed Or MultipleIndexesAndResources
     AllModes                        = 4 * 2 ^ 11 Or InactiveAllowed
     AllowDeletion                   = 5 * 2 ^ 11
     Application                     = 6 * 2 ^ 11
@@ -179,13 +181,13 @@ Public Enum ResourceMode
     Editable                        = 15 * 2 ^ 11
     Edition                         = 16 * 2 ^ 11
     Enabled                         = 17 * 2 ^ 11
-    Exclusive                       = 18 * 2 ^ 11
+    Exclusive                       = 18 * 2 ^ 11 Or MultipleIndexesAndResources
     FileSystemClient                = 19 * 2 ^ 11 Or InactiveAllowed
     Finalizable                     = 20 * 2 ^ 11
     GreenLine                       = 21 * 2 ^ 11
     IP                              = 22 * 2 ^ 11
     IPNetwork                       = 23 * 2 ^ 11
-    Include                         = 24 * 2 ^ 11
+    Include                         = 24 * 2 ^ 11 Or MultipleIndexesAndResources
     IsWriteableViaInputPortSet      = 25 * 2 ^ 11
     ' The levels are the bits of a value object's mode (the IP value resources name all five): as 032's BACnet values,
     ' several indexes and resources, shared, inactive allowed, dynamic.
