@@ -19,7 +19,11 @@ Public Class IP2SunblindModuleJsonTests
         Dim objects = project.ResourceManager.GetResources(GetType(IP2BacnetSunblindOutputObjectResource), True).Cast(Of IP2BacnetSunblindOutputObjectResource)().ToList()
 
         Assert.NotEmpty(objects)
-        Assert.All(objects, Sub(o) Assert.NotEmpty(o.ProvideWriteRequests()))
+        Assert.All(objects, Sub(o)
+                                Assert.NotEmpty(o.ProvideWriteRequests())
+                                Assert.Equal({IP2BacnetSunblindOutputObjectResource.BacnetSunblindOutputObjectBindingName, IP2BacnetSunblindOutputObjectResource.BacnetSunblindOutputObjectReliabilityBindingName},
+                                             o.BindingManager.GetBindings().Select(Function(b) b.Name.Value).OrderBy(Function(n) n.Length))
+                            End Sub)
     End Sub
 
 End Class

@@ -7,7 +7,7 @@ Imports Braretix.Gpl.Model.Shapes.Blocks.IP2.SmartSense
 
 ''' <summary>
 ''' IP2 change detection (034, with 037's SmartSense analyzers) against the IP2 controller stand-in (stubs/IP2Rest), with the
-''' IP2 plug-ins loaded: what GFX wrote or imported shows no change; a name changed on the controller does.
+''' IP2 plug-ins loaded: what GFX wrote shows no change, a name changed on the controller does; an import writes nothing there.
 ''' </summary>
 Public Class SmartSenseChangeDetectionTests
 
@@ -38,18 +38,18 @@ Public Class SmartSenseChangeDetectionTests
     End Sub
 
     <Fact>
-    Public Sub AnMBusDeviceImportedFromTheControllerShowsNoChange()
+    Public Sub AnMBusDeviceImportedFromTheControllerIsNotWrittenThere()
         Using files As New TempFolder(), session As New EmulatorGfxSession(StandIn, "--port {0} --files """ & files.Path & """", "*.IP2.dll")
             Using client = session.Client()
                 client.UploadString(session.Url & "/v2/services/gfx/mbus-device/Heat%20meter", "PUT", "{""key"":""Heat meter"",""baudrate"":2400,""addressing-mode"":""Primary"",""primary-address"":5,""polling-period"":300,""points"":{}}")
-            End Using
-            Dim project = session.App.ProjectManager.Project
-            ' What Import From Device...'s selection form runs for the device chosen.
-            Dim handler = ImportHandler.CreateImportHandler(GetType(IP2MBusDeviceResource), project)
-            handler.ImportObject(handler.ListObjects().Single(), Threading.CancellationToken.None)
+                Dim project = session.App.ProjectManager.Project
+                ' What Import From Device...'s selection form runs for the device chosen.
+                Dim handler = ImportHandler.CreateImportHandler(GetType(IP2MBusDeviceResource), project)
+                handler.ImportObject(handler.ListObjects().Single(), Threading.CancellationToken.None)
 
-            Assert.Equal("Heat meter", project.ResourceManager.GetResources(GetType(IP2MBusDeviceResource), True).Single().Name)
-            Assert.All(Detect(project).Results, Sub(r) Assert.Null(r.Change))
+                Assert.Equal("Heat meter", project.ResourceManager.GetResources(GetType(IP2MBusDeviceResource), True).Single().Name)
+                Assert.Equal("{}", client.DownloadString(session.Url & "/v2/services/gfx/configuration"))
+            End Using
         End Using
     End Sub
 

@@ -91,7 +91,7 @@ Namespace Configuration.IP2
 
         Protected Overrides Sub InternalSetupResource()
             MyBase.InternalSetupResource()
-            m_Bindings.Refresh(InDeserializationProcess, GetModuleResource() IsNot Nothing)
+            RefreshBindings()
         End Sub
 
         ''' <summary>

@@ -716,15 +716,6 @@ Namespace Configuration.Import.IP2
                 Throw New Braretix.Shared.Json.JSonReadException(New JObject(), String.Empty, "No device configuration to read from")
 
             res.AssignConfigurationData(config, True)
-
-            ' A resource the device holds under no GFX configuration gets one under its key, as a synchronization
-            ' writes it, so that the device's configuration is the imported resource's.
-            Dim deviceGfxConfiguration As GfxServiceDeviceConfigurationInfo = Nothing
-            If Not MyClass.TryReadResourceConfigurationFromGfxService(DirectCast(res, Configuration.IP2.IIP2Resource), deviceGfxConfiguration) Then
-                Dim dataHandler As Configuration.IP2.IP2ResourceConfigurationDataHandler = DirectCast(res, Configuration.IP2.IIP2Resource).ConfigurationDataHandler
-                Dim gfxWriteRequest = DirectCast(res, Configuration.IP2.IIP2Resource).ProvideWriteRequests().First(Function(r) dataHandler.IsGfxWriteRequest(r))
-                Call New Configuration.IP2.Synchronization.IP2ConfigurationRequestHandler(CType(res.DevicePlatform, IP2Platform)).SendRequest(gfxWriteRequest)
-            End If
         End Sub
 
         ''' <summary>
