@@ -52,13 +52,19 @@ Public Class GfxWizardTrendTests
     End Sub
 
     <Fact>
-    Public Sub ALiveTrendLogsValueAxisShowsTheValuesItReceives()
+    Public Sub ALiveTrendLogOpensWithAutoRangeSavedOffAndItsFirstValueWindowShowsTheValues()
         WithController1(
             Sub(main, app)
                 Dim block As New Shapes.Blocks.LiveTrendLog() With {.LogInterval = 201}
                 CType(app.ProjectManager.Project.Documents(0), DrawingDocument).Shapes.Add(block)
-                app.UIPlatform.GetType().GetMethod("OnViewLiveTrendLog", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(app.UIPlatform, {Nothing, block})
+                Dim view = Sub() app.UIPlatform.GetType().GetMethod("OnViewLiveTrendLog", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(app.UIPlatform, {Nothing, block})
+                view()
+                Dim first = Application.OpenForms.OfType(Of Forms.TrendLogView)().Single()
+                first.TrendLogManager.AutoRange = False ' Auto Range unchecked, kept when the window closes
+                first.Close()
+                view()
                 Dim trendLog = Application.OpenForms.OfType(Of Forms.TrendLogView)().Single()
+                Assert.False(trendLog.TrendLogManager.AutoRange)
                 Dim axis = trendLog.TrendLogManager.VerticalAxis(0)
                 For Each value In {20.0, 30.0, 10.0}
                     Threading.Thread.Sleep(250) ' past the block's log interval

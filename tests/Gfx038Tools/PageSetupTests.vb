@@ -6,12 +6,14 @@ Imports Braretix.Gpl.UI
 Public Class PageSetupTests
 
     <Fact>
-    Public Sub PageSetupListsThePrintersPapersAndOkAppliesTheChoice()
+    Public Sub PageSetupListsThePrintersPapersAndOkAppliesTheChoiceAndKeepsTheSheetsSize()
         Using main As New Forms.Main()
             main.Show()
             Application.DoEvents()
             Dim app = CType(GetType(Forms.Main).GetField("m_MainUI", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(main), GplApplication)
             app.CreateNewProject(False)
+            Dim sheet = CType(app.ProjectManager.ActiveDocument.Document, Gpl.Model.IDrawingDocument)
+            Dim sheetSize = sheet.PageSize ' 1100 x 850, no paper's size
             Dim papers As Integer = -1
             Dim current As String = Nothing
             Dim chosen As String = Nothing
@@ -39,6 +41,7 @@ Public Class PageSetupTests
             ' The printer's paper the print document has is shown as chosen.
             Assert.NotEmpty(current)
             Assert.Equal(chosen, app.DefaultPrintDocument.DefaultPageSettings.PaperSize.PaperName)
+            Assert.Equal(sheetSize, sheet.PageSize)
         End Using
     End Sub
 

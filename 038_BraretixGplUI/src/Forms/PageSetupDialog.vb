@@ -469,6 +469,7 @@ Partial Public Class PageSetupDialog
     ''' <summary>Init the document page size option with the document's page setup</summary>
     Private Sub LoadPageSizeOption()
         Dim docPageInfo As IDrawingDocument = CType(Document, IDrawingDocument)
+        m_PageSize = docPageInfo.PageSize
         Select Case docPageInfo.PageSetup.PageSizeOption
             Case PageSizeOptions.AsPrinter
                 SafelyCheckPageSizeOption(optSizeAsPrinter)

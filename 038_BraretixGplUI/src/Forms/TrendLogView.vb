@@ -52,10 +52,6 @@ Public Class TrendLogView
   End Sub
 
   Protected Overrides Sub PostInitialization()
-    ' The value axis follows the live values (its first window, -100 to 0, would hide them), as the PID
-    ' monitoring window's does; set after the chart's saved settings are loaded, so settings saved with Auto
-    ' Range off do not hide them again.
-    TrendLogManager.AutoRange = True
   End Sub
 
   Private Sub BuildDateTimeChart()
@@ -168,7 +164,7 @@ Public Class TrendLogView
 
           ' One axis per type index; the name check skips ports that share an index. The initial
           ' range is -100 to 100.
-          TrendLogManager.VerticalAxis.Add(New NumericVerticalAxisInfo(TrendLogManager, axisName, m_Colors(TypeIndex), Font, -100.0F, 100.0F) With {.GroupName = baseName})
+          TrendLogManager.VerticalAxis.Add(New NumericVerticalAxisInfo(TrendLogManager, axisName, m_Colors(TypeIndex), Font, -100.0F, 200.0F) With {.GroupName = baseName})
 
         End If
 

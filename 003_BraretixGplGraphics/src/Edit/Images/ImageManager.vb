@@ -325,8 +325,8 @@ Namespace Edit.Images
             ' A printer's own manager (Print Project) has painted nothing yet, so its links are routed here.
             m_Manager.MakeLinks(g)
             Dim state = g.Save()
-            g.TranslateTransform(translateLocation.X, translateLocation.Y)
             g.ScaleTransform(printPercent, printPercent)
+            g.TranslateTransform(translateLocation.X, translateLocation.Y)
             g.TranslateTransform(-logicRegion.X, -logicRegion.Y)
             g.SetClip(logicRegion)
             If drawGrid Then
