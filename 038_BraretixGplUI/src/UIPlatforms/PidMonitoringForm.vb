@@ -57,8 +57,8 @@ Namespace UIPlatforms
             TrendLogManager.HorizontalAxis.Add(New DateTimeHorizontalAxisInfo(TrendLogManager, horizontalAxisName(0), System.Drawing.Color.Green, Font, DateTime, DateTime.AddMinutes(4)) With {.BaseDisplayName = "Time", .GroupName = "H"})
             TrendLogManager.HorizontalAxis.Add(New DateTimeHorizontalAxisInfo(TrendLogManager, horizontalAxisName(2), colors(2), Font, DateTime, DateTime.AddMinutes(4)) With {.BaseDisplayName = "Time", .GroupName = "H"})
             ' declare the Y axys
-            TrendLogManager.VerticalAxis.Add(New NumericVerticalAxisInfo(TrendLogManager, "Value", System.Drawing.Color.Green, Font, -100, 200) With {.GroupName = ""})
-            TrendLogManager.VerticalAxis.Add(New NumericVerticalAxisInfo(TrendLogManager, "%", colors(2), Font, -1, 102) With {.GroupName = ""})
+            TrendLogManager.VerticalAxis.Add(New NumericVerticalAxisInfo(TrendLogManager, "Value", System.Drawing.Color.Green, Font, -100, 100) With {.GroupName = ""})
+            TrendLogManager.VerticalAxis.Add(New NumericVerticalAxisInfo(TrendLogManager, "%", colors(2), Font, -1, 101) With {.GroupName = ""})
             TrendLogManager.MaximumCount = 10000
             TrendLogManager.MultipleVerticalAxisPaint = False
 
