@@ -172,6 +172,12 @@ Partial Public Class SchedulerApplication
     ''' </summary>
     Private Sub ConnectToConnectionContext()
         If SchedulerApplicationRuntimeManager.Instance.PluginStarter.ConnectionContext IsNot Nothing Then
+            ' The server the new connection takes the place of is closed as the application's stop
+            ' closes it, so its reader reports nothing to the window.
+            If m_ObjectServer IsNot Nothing AndAlso m_ObjectServer IsNot SchedulerApplicationRuntimeManager.Instance.PluginStarter.ConnectionContext.Server Then
+                If TypeOf m_ObjectServer Is IEventSynchronizable Then CType(m_ObjectServer, IEventSynchronizable).Synchronizer = Nothing
+                m_ObjectServer.CloseConnection()
+            End If
             m_ObjectServer = SchedulerApplicationRuntimeManager.Instance.PluginStarter.ConnectionContext.Server
 
             If (Not m_ObjectServer Is Nothing) AndAlso TypeOf m_ObjectServer Is IEventSynchronizable Then

@@ -26,12 +26,12 @@ Public Class SchedulerConnectionTests
     End Sub
 
     <Fact>
-    Public Sub ExitClosesTheServerConnection()
+    Public Sub ConnectToServerWhileConnectedClosesTheOldServerAndExitTheNewOne()
         Dim port As Integer
         Dim standIn = StartBcpStandIn(port)
         Braretix.Scheduler.SchedulerApplicationRuntimeManager.InitializeDll(New String() {}, True)
         Dim runtime = Braretix.Scheduler.SchedulerApplicationRuntimeManager.Instance
-        ' The device picker the connection opens is cancelled, as by a user who picks no device.
+        ' The device picker each connection opens is cancelled, as by a user who picks no device.
         Dim picker As New System.Windows.Forms.Timer With {.Interval = 200}
         AddHandler picker.Tick, Sub() System.Windows.Forms.Application.OpenForms.OfType(Of Braretix.Scheduler.Utils.SelectDeviceMultiple)().ToList().ForEach(Sub(f) f.Close())
         Dim starterTypes = CType(GetType(PluginStartupManager).GetField("m_StarterTypes", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).GetValue(Nothing), List(Of Type))
@@ -43,9 +43,32 @@ Public Class SchedulerConnectionTests
                 picker.Start()
                 ' As BacnetAXConnectionHandler.Connect joins the server to the application.
                 PluginStartupManager.RegisterStarterType(GetType(Braretix.Scheduler.SchedulerBacnetPluginStarter))
-                PluginStartupManager.GetPluginStarter("bcsv3", runtime).SetConnectionContext(ObjectServerCreator.CreateAndOpenBacnetObjectServer(New Dictionary(Of String, String) From {
+                Dim connect = Sub() PluginStartupManager.GetPluginStarter("bcsv3", runtime).SetConnectionContext(ObjectServerCreator.CreateAndOpenBacnetObjectServer(New Dictionary(Of String, String) From {
                     {"serverendpoint", "localhost:" & port}, {"autoloadnetworktree", "True"}, {"username", "admin"}, {"password", "admin"}, {"directconnection", "True"}}))
+                connect()
+                Dim app = Braretix.Scheduler.SchedulerApplication.Instance
+                Dim first = app.ObjectServer
+                app.ConnectToDevice(DirectCast(first, BacnetObjectServer).Networks("BACnet").DeviceFolders("Floor 1").Devices("Controller1"), False, False, False)
+                ' A click on a time slot, Edit > New Event, a click on another slot; File > Connect To Server then closes the device
+                ' while the week view's timers tick, and connects anew.
+                Dim dayView = app.ScheduleManager.WeekViewManager.DayView
+                Dim click = Sub(y As Integer) GetType(System.Windows.Forms.Control).GetMethod("OnMouseDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(dayView, {New System.Windows.Forms.MouseEventArgs(System.Windows.Forms.MouseButtons.Left, 1, dayView.Width \ 2, y, 0)})
+                click(dayView.Height \ 3)
+                Dim controls As Func(Of System.Windows.Forms.Control, IEnumerable(Of System.Windows.Forms.Control)) = Function(c) c.Controls.Cast(Of System.Windows.Forms.Control)().SelectMany(Function(x) {x}.Concat(controls(x)))
+                controls(form).OfType(Of System.Windows.Forms.MenuStrip)().SelectMany(Function(s) s.Items.OfType(Of System.Windows.Forms.ToolStripMenuItem)()).SelectMany(Function(m) m.DropDownItems.OfType(Of System.Windows.Forms.ToolStripItem)()).First(Function(i) i.Text = "New Event").PerformClick()
+                Dim pump = Sub()
+                               Dim until = Date.Now.AddSeconds(0.5)
+                               While Date.Now < until
+                                   System.Windows.Forms.Application.DoEvents()
+                               End While
+                           End Sub
+                pump()
+                click(dayView.Height * 2 \ 3)
+                app.ConnectToDevice(Nothing, False, False, False)
+                pump()
+                connect()
                 picker.Stop()
+                Assert.False(first.IsOpen)
                 ' File > Exit closes the window; the application then stops as after Application.Run.
                 form.Close()
             End Using

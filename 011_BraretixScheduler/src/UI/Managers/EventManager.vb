@@ -394,8 +394,9 @@ Namespace UI.Managers
 
         Public ReadOnly Property EventAgent() As EventAgent
             Get
-                ' The platform key check runs on every read, before the lookup.
-                Application.PlatForm.CheckScheduleEditorKey(Application.ScheduleManager.Schedule)
+                ' The platform key check runs on every read, before the lookup; with no platform (the
+                ' device closed) there is none.
+                Application.PlatForm?.CheckScheduleEditorKey(Application.ScheduleManager.Schedule)
                 ' Returns Nothing when there is no schedule or its key is not registered for this
                 ' IdentifierID. Callers that dereference EventAgent depend on both conditions
                 ' holding.
