@@ -88,6 +88,27 @@ Public Class GfxWizardTrendTests
     End Sub
 
     <Fact>
+    Public Sub ValuesReleasedTogetherAllLeaveAViewerThatShowsNoWholeRow()
+        WithController1(
+            Sub(main, app)
+                Dim values As New List(Of Configuration.ResourceUsageInfo)
+                For i = 1 To 3 ' as three blocks dropped on the sheet take them
+                    values.Add(app.ProjectManager.Project.ResourceManager.CreateNextResource(GetType(BacnetAnalogValueResource)))
+                    values.Last().Active = True
+                Next
+                app.ShowResourceViewer()
+                Dim viewer = app.ResourcesViewer.ResourceViewers.OfType(Of UIPlatforms.ResourceViewers.Bacnet.ObjectsViewer)().Single()
+                app.ResourcesViewer.SelectResource(values(0)) ' the first row current
+                viewer.Parent.Height = 30 ' the pane's height at GFX's start: a row only in part
+                Application.DoEvents()
+                For Each value In values ' as deleting their blocks releases them
+                    value.Active = False
+                Next
+                Assert.Equal(0, viewer.RowCount)
+            End Sub)
+    End Sub
+
+    <Fact>
     Public Sub AnAnalogValueRenamedInTheResourceTreeKeepsItsNameInTheReopenedProject()
         WithController1(
             Sub(main, app)

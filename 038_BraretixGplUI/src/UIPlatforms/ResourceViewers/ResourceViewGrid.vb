@@ -413,6 +413,9 @@ Namespace UIPlatforms.ResourceViewers
         Protected Sub RemoveResourceWrapperFromView(ByVal wrapper As ResourceWrapper, ByVal removeFromCache As Boolean)
             If wrapper Is Nothing Then Return
             For Each row As DataGridViewRow In Rows.Cast(Of DataGridViewRow).Where(Function(r) r.Tag Is wrapper).ToList
+                ' Mono's grid moves the current cell off a removed row and scrolls to it, which fails
+                ' when no whole row is shown: the current cell is let go first.
+                If row Is CurrentRow Then CurrentCell = Nothing
                 Rows.Remove(row)
             Next
             If wrapper.Resource IsNot Nothing AndAlso FindRows(wrapper.Resource).Count = 0 Then
