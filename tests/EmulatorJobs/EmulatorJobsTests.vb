@@ -51,12 +51,14 @@ Public Class EmulatorJobsTests
     <Fact>
     Public Sub SynchronizeAndSaveProjectThenTheProjectIsReadBackFromTheDevice()
         Using session As New EmulatorGfxSession(Emulator, "-m Emulator -a 127.0.0.1 -p {0}")
-            AddProgram(session)
+            Dim add = AddProgram(session)
             Assert.True(session.App.CompileProject(True, True, True))
-            ' A second analog value, as the resource tree's Add action adds it, and a block of it on the sheet.
+            ' A second analog value, as the resource tree's Add action adds it, and a block of it on the sheet, fed by the Add.
             Dim resources = session.App.ProjectManager.Project.ResourceManager
             resources.AddResourceInfo(session.App.DevicePlatform.CreateResource(GetType(BacnetIPAnalogValueResource), resources.GetFirstResourceIndex(GetType(BacnetIPAnalogValueResource), True)))
-            session.App.ProjectManager.Project.Documents.OfType(Of DrawingDocument)().First().Shapes.Add(New IP.BacnetIPAnalogValue())
+            Dim second As New IP.BacnetIPAnalogValue()
+            session.App.ProjectManager.Project.Documents.OfType(Of DrawingDocument)().First().Shapes.Add(second)
+            Block.CreateLink(add.OutputPorts(0), second.InputPorts("Input"))
             ' Synchronize, as the wizard runs it: the platform's manager writes the project to the device.
             Dim manager = New Synchronization.DefaultSynchronizationManagerCreator().CreateSynchronizationManager(session.App.DevicePlatform)
             manager.SetResourceManager(session.App.ProjectManager.Project.ResourceManager)

@@ -42,7 +42,10 @@ Public Class IP2StandInJobsTests
     <Fact>
     Public Sub OnAReconnectChangeDetectionAtLoadReportsAChangeMadeOnTheController()
         Using files As New TempFolder(), session As New EmulatorGfxSession(Path.Combine("..", "..", "..", "stubs", "IP2Rest", "bin", "Debug", "IP2Rest.exe"), "--port {0} --files """ & files.Path & """")
-            session.App.ProjectManager.Project.Documents.OfType(Of DrawingDocument)().First().Shapes.Add(New IP2.IP2BacnetAnalogValue())
+            Dim constant As New InternalConstantNumeric(1), value As New IP2.IP2BacnetAnalogValue()
+            session.App.ProjectManager.Project.Documents.OfType(Of DrawingDocument)().First().Shapes.Add(constant)
+            session.App.ProjectManager.Project.Documents.OfType(Of DrawingDocument)().First().Shapes.Add(value)
+            Block.CreateLink(constant.OutputPorts(0), value.InputPorts("Input"))
             Assert.True(session.App.CompileProject(True, True, True), String.Join(Environment.NewLine, session.Dialogs))
             Assert.True(session.App.SaveProject(), String.Join(Environment.NewLine, session.Dialogs))
             session.RenameOnDevice("/v2/services/bacnet/local/objects/analog-value/1")

@@ -5,7 +5,7 @@ Imports Braretix.Gpl.Model.CodeLibrary
 Imports Braretix.Gpl.UI
 Imports ToolboxModel = Braretix.Gpl.ToolboxBuilder.Model
 
-''' <summary>The Toolbox Builder (024) laying out the toolbox project of two snippets GFX (038) saved.</summary>
+''' <summary>The Toolbox Builder (024) laying out the toolbox project of snippets GFX (038) saved, and the references it takes for them.</summary>
 Public Class ToolboxBuildTests
 
     <Fact>
@@ -37,6 +37,22 @@ Public Class ToolboxBuildTests
             For Each name In {"PumpControl", "FanControl"}
                 Assert.Contains("Class " & name, File.ReadAllText(Path.Combine(output, toolbox.Containers(0).ProgramaticName, name & ".vb")))
             Next
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub AnIP2ValueSnippetReferencesTheAssemblyOfItsBlocksBaseType()
+        Using folder As New TempFolder()
+            Dim snippetFile = Path.Combine(folder.Path, "Setpoint" & Braretix.Gpl.Info.Odm.OdmInfo.CodeSnippetSaveExtensions)
+            Dim selection As New Shapes.GraphicalObjectCollection()
+            selection.Add(New Shapes.Blocks.IP2.IP2BacnetAnalogValue())
+            CodeLibraryStreamManager.Instance.SaveSnippet(CodeSnippetPlaceHolder.BuildFromObjects(selection, New Platforms.IP2.IP2Platform(New Braretix.Network.Data.DynamicDevice(), Nothing)), snippetFile)
+            ' As Build › Build Toolbox generates the snippet's class and takes the references of its toolbox project.
+            Using parser As New ToolboxModel.SnippetParser(snippetFile) With {.ClassFilename = Path.Combine(folder.Path, "Setpoint.vb"), .ClassName = "Setpoint", .ClassNamespace = "Tools", .ProgrammaticName = "Setpoint"}
+                parser.GenerateClass()
+                Dim references = CType(GetType(ToolboxModel.SnippetParser).GetProperty("References", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(parser), List(Of String))
+                Assert.Contains("RALNEZO.Gpl.Model.IP.dll", references) ' BacnetIPAnalogValue, the base of the IP2 block
+            End Using
         End Using
     End Sub
 

@@ -32,10 +32,13 @@ Public Class GfxModelStartTests
             Dim empty = platform.CreateCompiler()
             empty.CompileProject(project)
             Dim sheet As New DrawingDocument("Main")
-            Dim source As New Absolute(), target As New Absolute()
-            sheet.Shapes.Add(source)
-            sheet.Shapes.Add(target)
+            Dim constant As New InternalConstantNumeric(-2), source As New Absolute(), target As New Absolute(), result As New OutgoingTag() With {.TagName = "Result"}
+            For Each shape In New Block() {constant, source, target, result}
+                sheet.Shapes.Add(shape)
+            Next
+            Block.CreateLink(constant.OutputPorts(0), source.InputPorts(0))
             Block.CreateLink(CType(source.OutputPorts(0), IOutputPort), CType(target.InputPorts(0), IInputPort))
+            Block.CreateLink(target.OutputPorts(0), result.InputPorts(0))
             project.Documents.Add(sheet)
 
             Dim compiler = platform.CreateCompiler()

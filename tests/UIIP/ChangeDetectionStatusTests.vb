@@ -11,7 +11,10 @@ Public Class ChangeDetectionStatusTests
     <Fact>
     Public Sub TheCountOfChangesOnTheControllerShowsWholeInTheStatusBar()
         Using files As New TempFolder(), session As New EmulatorGfxSession(Path.Combine("..", "..", "..", "stubs", "IP2Rest", "bin", "Debug", "IP2Rest.exe"), "--port {0} --files """ & files.Path & """")
-            session.App.ProjectManager.Project.Documents.OfType(Of DrawingDocument)().First().Shapes.Add(New Shapes.Blocks.IP2.IP2BacnetAnalogValue())
+            Dim constant As New Shapes.Blocks.InternalConstantNumeric(1), value As New Shapes.Blocks.IP2.IP2BacnetAnalogValue()
+            session.App.ProjectManager.Project.Documents.OfType(Of DrawingDocument)().First().Shapes.Add(constant)
+            session.App.ProjectManager.Project.Documents.OfType(Of DrawingDocument)().First().Shapes.Add(value)
+            Shapes.Blocks.Block.CreateLink(constant.OutputPorts(0), value.InputPorts("Input"))
             Assert.True(session.App.CompileProject(True, True, True), String.Join(Environment.NewLine, session.Dialogs))
             session.RenameOnDevice("/v2/services/bacnet/local/objects/analog-value/1")
             IP2ChangeDetectionManager.GetGlobalInstance(session.App.ProjectManager.Project).RequestDetection()

@@ -24,7 +24,7 @@ Namespace ClassLoader.Model
 
         ''' <summary>
         ''' Writes the class to classFilename and returns the file names of the assemblies its
-        ''' shapes come from (the references of the toolbox project).
+        ''' shapes' types and their base types come from (the references of the toolbox project).
         ''' </summary>
         Public Function GenerateClass(ByVal file As String, ByVal classFilename As String, ByVal className As String, ByVal classNamespace As String, ByVal programmaticName As String, ByVal autoHandleVariableNames As Boolean, ByVal imageString As String, ByVal color As Color, ByVal category As BlockCategory, ByVal exposeContent As Boolean, ByVal extraInformation As String) As List(Of String)
             If m_Snippet Is Nothing Then ParseSnippetFile(file)
@@ -33,8 +33,12 @@ Namespace ClassLoader.Model
             Dim references As New List(Of String)
             For Each shape As Shape In m_Snippet.Snippet.OfType(Of Shape)()
                 document.Shapes.Add(shape)
-                Dim reference As String = Path.GetFileName(shape.GetType().Assembly.Location)
-                If Not references.Contains(reference) Then references.Add(reference)
+                Dim shapeType As Type = shape.GetType()
+                Do While shapeType IsNot GetType(Object)
+                    Dim reference As String = Path.GetFileName(shapeType.Assembly.Location)
+                    If Not references.Contains(reference) Then references.Add(reference)
+                    shapeType = shapeType.BaseType
+                Loop
             Next
 
             Dim parameters As New ClassGeneratorParameters(document, className)

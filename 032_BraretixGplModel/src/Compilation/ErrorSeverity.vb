@@ -29,14 +29,14 @@ Namespace Compilation
 
       ''' ----------------------------------------------------------------------
       ''' <summary>
-      ''' An error which blocks sending the output to the device
+      ''' An error which blocks sending the output to the device: a Critical error
       ''' </summary>
       ''' ----------------------------------------------------------------------
-      [Error] = 3
+      [Error] = Critical
 
       ''' <summary>
-      ''' An error after which the block's code cannot be generated. No file settles the value: the next one.
+      ''' An error after which the block's code cannot be generated: a Critical error.
       ''' </summary>
-      CanNotContinueError = 4
+      CanNotContinueError = Critical
    End Enum
 End Namespace

@@ -220,11 +220,11 @@ Namespace Compilation.StackBased
                     ' do nothing, the user requested to stop the compilation
                 Catch ex As Exception
                     ' With False passed in, only post-build tasks whose RunMode is Always run. The
-                    ' exception's message becomes an error with no block that blocks sending the
-                    ' output. This includes the ApplicationException thrown by the stack simulation.
+                    ' exception's message becomes a Critical error with no block. This includes
+                    ' the ApplicationException thrown by the stack simulation.
                     RunPostBuildTasks(project, masterDocument, False)
                     LogManager.GetLogger("PlatformTraceSource").Error(My.Resources.Model_Strings.ProjectCodeCompiler_CompileProject_BuildFailed)
-                    GenerateCompilationError(CType(Nothing, Block), Nothing, ex.Message, ErrorSeverity.Error)
+                    GenerateCompilationError(CType(Nothing, Block), Nothing, ex.Message, ErrorSeverity.Critical)
                 End Try
             End If
         End Sub

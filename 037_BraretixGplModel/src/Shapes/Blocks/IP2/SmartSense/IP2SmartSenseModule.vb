@@ -26,6 +26,12 @@ Namespace Shapes.Blocks.IP2.SmartSense
             MyBase.New(info, context)
         End Sub
 
+        Public Overrides Function Clone() As Shape
+            Dim clonedModule As New IP2SmartSenseModule()
+            CopyShapeProperties(clonedModule)
+            Return clonedModule
+        End Function
+
         ''' <summary>
         ''' The alarm setpoint of the IP module becomes a high limit, a low limit and a deadband on IP2,
         ''' one set per sensor with alarms. They are hidden, like the base alarm inputs.
