@@ -6,7 +6,7 @@ Imports Braretix.Gpl.Model.Platforms.IP
 Imports Braretix.Gpl.UI
 Imports Braretix.Network.Data
 
-''' <summary>The SmartSensor group's blocks (033) dropped on an IP sheet: two of each take their own modules, create their objects and build.</summary>
+''' <summary>The SmartSensor group's blocks (033) dropped on an IP sheet: two of each take their own modules, create their objects and build, and so does a Duplicate of the pair.</summary>
 Public Class IPSmartSensorBlockTests
 
     <Fact>
@@ -31,6 +31,34 @@ Public Class IPSmartSensorBlockTests
             Assert.Equal({0, 1}, resources.GetResources(GetType(IPSmartVueModuleResource), True).Select(Function(r) r.Index))
             Assert.Equal({0, 1}, resources.GetResources(GetType(IPMultiSensorResource), True).Select(Function(r) r.Index))
             Assert.Equal(6, resources.GetResources(GetType(BacnetIPMultiSensorObjectResource), True).Count)
+            Dim compiler = project.DevicePlatform.CreateCompiler()
+            compiler.CompileProject(project)
+            Assert.All(compiler.Output.Errors, Sub(e) Assert.True(e.Severity = Compilation.ErrorSeverity.Warning OrElse e.Severity = Compilation.ErrorSeverity.Message, e.Message))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub DuplicatedComSensorAndMultiSensorTakeTheNextModulesWithTheirOwnObjects()
+        Using main As New Forms.Main()
+            main.Show()
+            Application.DoEvents()
+            Dim app = CType(GetType(Forms.Main).GetField("m_MainUI", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(main), GplApplication)
+            app.CreateNewProject(False)
+            Dim project = app.ProjectManager.Project
+            project.SetDevicePlatform(New IPPlatform(New DynamicDevice(), Nothing))
+            Dim sheet = project.Documents.OfType(Of DrawingDocument)().Single()
+            Dim comSensor As New Shapes.Blocks.IP.IPSmartVueModule(), multiSensor As New Shapes.Blocks.IP.IPMultiSensor()
+            sheet.Shapes.Add(comSensor)
+            sheet.Shapes.Add(multiSensor)
+            Shapes.Blocks.Block.CreateLink(CType(comSensor.OutputPorts("SpaceTemp"), Shapes.Blocks.IOutputPort), multiSensor.SensorZoneInput)
+
+            ' as Edit > Duplicate (Ctrl+D) makes one copy, with the toolbar's Auto Increment Number on
+            CodeLibrary.CodeSnippetPlaceHolder.BuildFromObjects(New Shapes.GraphicalObjectCollection From {comSensor, multiSensor}, project.DevicePlatform).AddCodeSnippetInDrawingDocument("Copy", sheet, New Drawing.Point(0, 300), True, True, True, New Commands.CompositeCommand(), False, False)
+
+            Dim resources = project.ResourceManager
+            Assert.Equal({0, 1}, resources.GetResources(GetType(IPSmartVueModuleResource), True).Select(Function(r) r.Index))
+            Assert.Equal({5010, 5020}, resources.GetResources(GetType(BacnetIPSmartVueObjectResource), True).Select(Function(r) r.Index).OrderBy(Function(i) i))
+            Assert.Equal({7010, 7011, 7012, 7020, 7021, 7022}, resources.GetResources(GetType(BacnetIPMultiSensorObjectResource), True).Select(Function(r) r.Index).OrderBy(Function(i) i))
             Dim compiler = project.DevicePlatform.CreateCompiler()
             compiler.CompileProject(project)
             Assert.All(compiler.Output.Errors, Sub(e) Assert.True(e.Severity = Compilation.ErrorSeverity.Warning OrElse e.Severity = Compilation.ErrorSeverity.Message, e.Message))

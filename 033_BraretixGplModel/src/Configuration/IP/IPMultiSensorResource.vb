@@ -355,6 +355,9 @@ Public Class IPMultiSensorResource
 
       '   Check if the relation points to module I/O.
       If TypeOf relation.ToResource Is BacnetIPMultiSensorObjectResource Then
+         '   An object copied in (Duplicate, Paste) takes the place of the one this module already holds for its input type.
+         Dim held As ResourceUsageInfo = Me.ResourceManager.GetResourceInfo(relation.ToResource.GetType(), MultiSensorObjectsResourceIndexOffset + ((Me.Index + 1) * 10) + DirectCast(relation.ToResource, BacnetIPMultiSensorObjectResource).InputType.Value)
+         If held IsNot Nothing AndAlso held IsNot relation.ToResource Then held.Delete()
          '   Update resource's index.
          Me.UpdateAssocietedObjectResourceIndex(Me.Index, DirectCast(relation.ToResource, BacnetIPMultiSensorObjectResource))
 

@@ -399,6 +399,9 @@ Browsable(False)>
       MyBase.NotifyRelationAdded(relation)
 
       If TypeOf relation.ToResource Is BacnetIPSmartVueObjectResource Then
+        ' An object copied in (Duplicate, Paste) takes the place of the one this module already holds for its input type.
+        Dim held As ResourceUsageInfo = Me.ResourceManager.GetResourceInfo(relation.ToResource.GetType(), GetInputResourceIndex(DirectCast(relation.ToResource, BacnetIPSmartVueObjectResource).InputType.Value))
+        If held IsNot Nothing AndAlso held IsNot relation.ToResource Then held.Delete()
         ' Every new input child is moved to the index that matches this module and its input type.
         UpdateAccociatedObjectResourceIndex(Me.Index, DirectCast(relation.ToResource, BacnetIPSmartVueObjectResource))
 
