@@ -95,12 +95,13 @@ Public NotInheritable Class ProjectStreamManager
             formatter.SurrogateSelector = New ProjectSerializationSurrogateSelector()
             formatter.Context = New StreamingContext(StreamingContextStates.File, deserializationContext)
 
-            Dim graph As Object
+            Dim graph As Object = Nothing
             Try
                 graph = formatter.Deserialize(stream)
             Finally
-                ' Objects waiting for the whole graph (ports, resources) complete now.
-                deserializationContext.NotifyDeserializationProcessCompleted()
+                ' Objects waiting for the whole graph (ports, resources) complete now; a code
+                ' snippet's complete at insert, once its relations are set up.
+                If TypeOf graph IsNot CodeLibrary.CodeSnippetPlaceHolder Then deserializationContext.NotifyDeserializationProcessCompleted()
             End Try
 
             missingReferences.AddRange(binder.MissingReferenceList)

@@ -93,6 +93,14 @@ Namespace Configuration.IP2
             m_Bindings.Refresh(InDeserializationProcess, GetModuleResource() IsNot Nothing)
         End Sub
 
+        Protected Overrides Sub NotifyRelationAdded(relation As ResourceRelationship)
+            MyBase.NotifyRelationAdded(relation)
+            ' The bindings are set up once the multi sensor module is related.
+            If TypeOf relation.FromResource Is IP2MultiSensorResource AndAlso relation.Type = ResourceRelationshipType.Association Then
+                m_Bindings.Refresh(InDeserializationProcess, True)
+            End If
+        End Sub
+
         Public Overrides Sub Delete()
             BindingManager.UnregisterBindings()
             MyBase.Delete()
