@@ -482,9 +482,9 @@ Namespace Configuration.IP2
         End Sub
 
         Private Function TryRefreshBinding(ByVal name As String) As Boolean
-            ' Returns False and builds nothing while deserializing, in a project without a platform (a
-            ' code snippet's own, as Duplicate builds one) or when no module is related. Callers ignore the result.
-            If InDeserializationProcess OrElse DevicePlatform Is Nothing Then 'The deserialization process will restore the coherence between entities
+            ' Returns False and builds nothing while deserializing or when no module is related.
+            ' Callers ignore the result.
+            If InDeserializationProcess Then 'The deserialization process will restore the coherence between entities
                 Return False
             End If
             If GetModuleResource() Is Nothing Then
