@@ -1407,6 +1407,14 @@ Namespace Infragistics.Win.UltraWinTree
             End If
         End Sub
 
+        ''' <summary>Ends an update with every node laid out again, as Infragistics' tree does. Mono's tree lays its rows out again
+        ''' only when a change it saw in view asked for it: a node expanded below the rows in view (the object tree's first show
+        ''' opens the selected object's groups inside an update) does not ask, and the nodes after it kept their rows.</summary>
+        Public Shadows Sub EndUpdate()
+            GetType(TreeView).GetField("update_needed", System.Reflection.BindingFlags.Instance Or System.Reflection.BindingFlags.NonPublic)?.SetValue(Me, True)
+            MyBase.EndUpdate()
+        End Sub
+
         Public Sub RefreshSort()
             If Sorted Then Sort()
             Dim active = ActiveNode

@@ -34,4 +34,27 @@ Public Class ObjectTreeWindowTests
         End Using
     End Sub
 
+    Private Class Manager
+        Inherits DisplayableObjectTreeManager
+    End Class
+
+    <Fact>
+    Public Sub AGroupOpenedBelowTheRowsInViewAtTheFirstShowMovesTheGroupsAfterItDown()
+        Dim manager As New Manager()
+        For i = 1 To 30
+            manager.DisplayableObjects.Add(New Group())
+        Next
+        Dim selected As New Group()
+        manager.DisplayableObjects(20).DisplayableObjects.Add(selected)
+        manager.SelectedObjects.Add(selected)
+        Using tree As New ObjectTreeDisplayer() With {.Size = New System.Drawing.Size(500, 300)}
+            tree.TreeManager = manager
+            tree.Show()
+            Application.DoEvents()
+            Dim rows = CType(tree.Controls.Find("utvObjects", True).Single(), Infragistics.Win.UltraWinTree.UltraTree).Nodes.Select(Function(n) n.Bounds.Y).ToList()
+            ' The group opened at the first show holds one row more than the others.
+            Assert.Equal(2 * (rows(1) - rows(0)), rows(21) - rows(20))
+        End Using
+    End Sub
+
 End Class
