@@ -44,4 +44,36 @@ Public Class LightSunblindModuleSaveTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub ASecondModuleShowsItsAddressOnceTypedAndTheClashOnIt()
+        Using main As New Forms.Main(), form As New Form()
+            main.Show()
+            Application.DoEvents()
+            Dim app = CType(GetType(Forms.Main).GetField("m_MainUI", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(main), GplApplication)
+            app.CreateNewProject(False)
+            app.ProjectManager.Project.SetDevicePlatform(New IPPlatform(New DynamicDevice(), Nothing))
+            Dim resources = app.ProjectManager.Project.ResourceManager
+            Dim add = Function()
+                          Dim added = CType(app.ProjectManager.Project.DevicePlatform.CreateResource(GetType(BacnetIPLightAndSunblindModuleResource), resources.GetFirstResourceIndex(GetType(BacnetIPLightAndSunblindModuleResource), True)), BacnetIPLightAndSunblindModuleResource)
+                          resources.AddResourceInfo(added)
+                          Return added
+                      End Function
+            add().ModuleIdentifier.Value = 1
+            ' The tree shows the second module's panel while it has no type, then Light Module is chosen in it.
+            Dim second = add()
+            Dim panel As New UIPlatforms.IP.BacnetIPLightAndSunblindModuleConfiguration(app)
+            form.Controls.Add(panel)
+            form.Show()
+            panel.PropertyContainer = second
+            second.ModuleIdentifier.Value = 1
+            Application.DoEvents()
+            Dim address = Braretix.Network.Win.ObjectBindingHelper.FindPropertyEditorControl(panel, second.Number)
+            Assert.NotNull(address)
+            Assert.ThrowsAny(Of Exception)(Sub() CType(panel, Braretix.Network.Win.ObjectTree.ISupportsValidation).Validate()) ' OK refused
+            Assert.Equal("More than one light and sunblind module shares the same address.", address.CustomError)
+            second.Number.Value = 1
+            CType(panel, Braretix.Network.Win.ObjectTree.ISupportsValidation).Validate()
+        End Using
+    End Sub
+
 End Class
