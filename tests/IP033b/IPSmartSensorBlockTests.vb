@@ -11,15 +11,7 @@ Public Class IPSmartSensorBlockTests
 
     <Fact>
     Public Sub TwoComSensorAndTwoMultiSensorBlocksLandWithTheirObjectsAndBuild()
-        Using main As New Forms.Main()
-            main.Show()
-            Application.DoEvents()
-            Dim app = CType(GetType(Forms.Main).GetField("m_MainUI", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(main), GplApplication)
-            app.CreateNewProject(False)
-            Dim project = app.ProjectManager.Project
-            project.SetDevicePlatform(New IPPlatform(New DynamicDevice(), Nothing))
-            Dim sheet = project.Documents.OfType(Of DrawingDocument)().Single()
-
+        OnANewIPSheet(Sub(project, sheet)
             For i = 1 To 2
                 Dim comSensor As New Shapes.Blocks.IP.IPSmartVueModule(), multiSensor As New Shapes.Blocks.IP.IPMultiSensor()
                 sheet.Shapes.Add(comSensor) ' as a drop from the toolbox adds it
@@ -31,22 +23,12 @@ Public Class IPSmartSensorBlockTests
             Assert.Equal({0, 1}, resources.GetResources(GetType(IPSmartVueModuleResource), True).Select(Function(r) r.Index))
             Assert.Equal({0, 1}, resources.GetResources(GetType(IPMultiSensorResource), True).Select(Function(r) r.Index))
             Assert.Equal(6, resources.GetResources(GetType(BacnetIPMultiSensorObjectResource), True).Count)
-            Dim compiler = project.DevicePlatform.CreateCompiler()
-            compiler.CompileProject(project)
-            Assert.All(compiler.Output.Errors, Sub(e) Assert.True(e.Severity = Compilation.ErrorSeverity.Warning OrElse e.Severity = Compilation.ErrorSeverity.Message, e.Message))
-        End Using
+        End Sub)
     End Sub
 
     <Fact>
     Public Sub DuplicatedComSensorAndMultiSensorTakeTheNextModulesWithTheirOwnObjects()
-        Using main As New Forms.Main()
-            main.Show()
-            Application.DoEvents()
-            Dim app = CType(GetType(Forms.Main).GetField("m_MainUI", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(main), GplApplication)
-            app.CreateNewProject(False)
-            Dim project = app.ProjectManager.Project
-            project.SetDevicePlatform(New IPPlatform(New DynamicDevice(), Nothing))
-            Dim sheet = project.Documents.OfType(Of DrawingDocument)().Single()
+        OnANewIPSheet(Sub(project, sheet)
             Dim comSensor As New Shapes.Blocks.IP.IPSmartVueModule(), multiSensor As New Shapes.Blocks.IP.IPMultiSensor()
             sheet.Shapes.Add(comSensor)
             sheet.Shapes.Add(multiSensor)
@@ -59,6 +41,20 @@ Public Class IPSmartSensorBlockTests
             Assert.Equal({0, 1}, resources.GetResources(GetType(IPSmartVueModuleResource), True).Select(Function(r) r.Index))
             Assert.Equal({5010, 5020}, resources.GetResources(GetType(BacnetIPSmartVueObjectResource), True).Select(Function(r) r.Index).OrderBy(Function(i) i))
             Assert.Equal({7010, 7011, 7012, 7020, 7021, 7022}, resources.GetResources(GetType(BacnetIPMultiSensorObjectResource), True).Select(Function(r) r.Index).OrderBy(Function(i) i))
+        End Sub)
+    End Sub
+
+    ''' <summary>Runs a test on the sheet of a new project of GFX's main window on the IP platform, then builds the project: no error.</summary>
+    Private Shared Sub OnANewIPSheet(test As Action(Of Project, DrawingDocument))
+        Using main As New Forms.Main()
+            main.Show()
+            Application.DoEvents()
+            Dim app = CType(GetType(Forms.Main).GetField("m_MainUI", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(main), GplApplication)
+            app.CreateNewProject(False)
+            Dim project = app.ProjectManager.Project
+            project.SetDevicePlatform(New IPPlatform(New DynamicDevice(), Nothing))
+            Dim sheet = project.Documents.OfType(Of DrawingDocument)().Single()
+            test(project, sheet)
             Dim compiler = project.DevicePlatform.CreateCompiler()
             compiler.CompileProject(project)
             Assert.All(compiler.Output.Errors, Sub(e) Assert.True(e.Severity = Compilation.ErrorSeverity.Warning OrElse e.Severity = Compilation.ErrorSeverity.Message, e.Message))
