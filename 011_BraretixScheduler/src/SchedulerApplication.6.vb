@@ -72,7 +72,7 @@ Partial Public Class SchedulerApplication
             Case "SelectedAppointments"
                 ' seems we are changing from one selection item to none; so we need to set edit mode to false.
                 If e.NewPropertyValue <> 1 OrElse Not Me.AppointmentEditing Then _
-                    Me.AppointmentEditing = False : Me.ResetTypeOperationMenuEnability(TryCast(Me.PlatForm.DataManager.SelectedDataObject, Schedule))
+                    Me.AppointmentEditing = False : Me.ResetTypeOperationMenuEnability(TryCast(Me.PlatForm?.DataManager.SelectedDataObject, Schedule))
                 Me.ResetMenuToolbarAvailabilities(Me.CurrentView)
             Case "DefaultValueChanged"
                 RaiseEvent PropertyChanged(Me, e)

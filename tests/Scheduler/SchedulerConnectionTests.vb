@@ -49,7 +49,7 @@ Public Class SchedulerConnectionTests
                 Dim app = Braretix.Scheduler.SchedulerApplication.Instance
                 Dim first = app.ObjectServer
                 app.ConnectToDevice(DirectCast(first, BacnetObjectServer).Networks("BACnet").DeviceFolders("Floor 1").Devices("Controller1"), False, False, False)
-                ' A click on a time slot, Edit > New Event, a click on another slot; File > Connect To Server then closes the device
+                ' A click on a time slot, Edit > New Event, left selected; File > Connect To Server then closes the device
                 ' while the week view's timers tick, and connects anew.
                 Dim dayView = app.ScheduleManager.WeekViewManager.DayView
                 Dim click = Sub(y As Integer) GetType(System.Windows.Forms.Control).GetMethod("OnMouseDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(dayView, {New System.Windows.Forms.MouseEventArgs(System.Windows.Forms.MouseButtons.Left, 1, dayView.Width \ 2, y, 0)})
@@ -63,8 +63,8 @@ Public Class SchedulerConnectionTests
                                End While
                            End Sub
                 pump()
-                click(dayView.Height * 2 \ 3)
                 app.ConnectToDevice(Nothing, False, False, False)
+                Assert.False(app.MainControl.Enabled)
                 pump()
                 connect()
                 picker.Stop()
