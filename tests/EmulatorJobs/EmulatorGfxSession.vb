@@ -94,6 +94,11 @@ Public NotInheritable Class EmulatorGfxSession
         App = CType(GetType(Forms.Main).GetField("m_MainUI", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(Main), GplApplication)
     End Sub
 
+    ''' <summary>A session on the IP2 controller stand-in (stubs/IP2Rest), which keeps its GFX files in the folder given.</summary>
+    Public Shared Function OnIP2StandIn(files As TempFolder, Optional plugIns As String = Nothing) As EmulatorGfxSession
+        Return New EmulatorGfxSession(Path.Combine("..", "..", "..", "stubs", "IP2Rest", "bin", "Debug", "IP2Rest.exe"), "--port {0} --files """ & files.Path & """", plugIns)
+    End Function
+
     ''' <summary>A client of the device's REST API with the user GFX signs in with.</summary>
     Public Function Client() As WebClient
         Dim signedIn As New WebClient()

@@ -10,7 +10,7 @@ Public Class IP2StandInJobsTests
 
     <Fact>
     Public Sub TheSentProgramsConfigurationChangedOnTheControllerIsDetected()
-        Using files As New TempFolder(), session As New EmulatorGfxSession(Path.Combine("..", "..", "..", "stubs", "IP2Rest", "bin", "Debug", "IP2Rest.exe"), "--port {0} --files """ & files.Path & """")
+        Using files As New TempFolder(), session = EmulatorGfxSession.OnIP2StandIn(files)
             Dim sheet = session.App.ProjectManager.Project.Documents.OfType(Of DrawingDocument)().First()
             Dim first As New InternalConstantNumeric(3.25), second As New InternalConstantNumeric(4.5), add As New Add()
             Dim analogValue As New IP2.IP2BacnetAnalogValue()
@@ -41,7 +41,7 @@ Public Class IP2StandInJobsTests
 
     <Fact>
     Public Sub OnAReconnectChangeDetectionAtLoadReportsAChangeMadeOnTheController()
-        Using files As New TempFolder(), session As New EmulatorGfxSession(Path.Combine("..", "..", "..", "stubs", "IP2Rest", "bin", "Debug", "IP2Rest.exe"), "--port {0} --files """ & files.Path & """")
+        Using files As New TempFolder(), session = EmulatorGfxSession.OnIP2StandIn(files)
             Dim constant As New InternalConstantNumeric(1), value As New IP2.IP2BacnetAnalogValue()
             session.App.ProjectManager.Project.Documents.OfType(Of DrawingDocument)().First().Shapes.Add(constant)
             session.App.ProjectManager.Project.Documents.OfType(Of DrawingDocument)().First().Shapes.Add(value)
@@ -64,7 +64,7 @@ Public Class IP2StandInJobsTests
 
     <Fact>
     Public Sub TheProjectSavedToTheControllerIsReadBackFromIt()
-        Using files As New TempFolder(), session As New EmulatorGfxSession(Path.Combine("..", "..", "..", "stubs", "IP2Rest", "bin", "Debug", "IP2Rest.exe"), "--port {0} --files """ & files.Path & """")
+        Using files As New TempFolder(), session = EmulatorGfxSession.OnIP2StandIn(files)
             session.App.ProjectManager.Project.Documents.OfType(Of DrawingDocument)().First().Name = "Saved on the controller"
             Assert.True(session.App.SaveProject(), String.Join(Environment.NewLine, session.Dialogs)) ' File > Save > Save Project
             Assert.Empty(session.Dialogs)

@@ -10,10 +10,7 @@ Public Class IP2LightModuleJsonTests
 
     <Fact>
     Public Sub ALightModuleIsWrittenWithTheTypeChosen()
-        Dim device As New DynamicDevice()
-        device.AddService(New VirtualDeviceInformationService(device, "IP2", "1", "IP2Controller", "IP2 Controller", New Version(1, 0)))
-        Dim project As New Project()
-        project.SetDevicePlatform(New IP2Platform(device, Nothing))
+        Dim project = NewIP2ControllerProject()
         Dim lightModule = CType(project.ResourceManager.CreateNextResource(GetType(IP2BacnetLightAndSunblindModuleResource)), IP2BacnetLightAndSunblindModuleResource)
         lightModule.ModuleIdentifier.Value = 1 ' Light Module
 
@@ -21,5 +18,14 @@ Public Class IP2LightModuleJsonTests
 
         Assert.Equal("LightModule", CStr(written.SelectTokens("..configured-module-type").Single()))
     End Sub
+
+    ''' <summary>A new project on the IP2 platform of a device that reports the IP2 controller's model (IP2Controller).</summary>
+    Friend Shared Function NewIP2ControllerProject() As Project
+        Dim device As New DynamicDevice()
+        device.AddService(New VirtualDeviceInformationService(device, "IP2", "1", "IP2Controller", "IP2 Controller", New Version(1, 0)))
+        Dim project As New Project()
+        project.SetDevicePlatform(New IP2Platform(device, Nothing))
+        Return project
+    End Function
 
 End Class

@@ -1,18 +1,11 @@
-Imports Braretix.Gpl.Model
 Imports Braretix.Gpl.Model.Configuration.IP2
-Imports Braretix.Gpl.Model.Platforms.IP2
-Imports Braretix.Network.Data
-Imports Braretix.Network.Data.Services.Virtuals
 
 ''' <summary>IP2 synchronization (034): a module made a sunblind module writes its sunblind objects with their bindings.</summary>
 Public Class IP2SunblindModuleJsonTests
 
     <Fact>
     Public Sub ASunblindModulesObjectsAreWrittenWithTheirBindings()
-        Dim device As New DynamicDevice()
-        device.AddService(New VirtualDeviceInformationService(device, "IP2", "1", "IP2Controller", "IP2 Controller", New Version(1, 0)))
-        Dim project As New Project()
-        project.SetDevicePlatform(New IP2Platform(device, Nothing))
+        Dim project = IP2LightModuleJsonTests.NewIP2ControllerProject()
         Dim sunblindModule = CType(project.ResourceManager.CreateNextResource(GetType(IP2BacnetLightAndSunblindModuleResource)), IP2BacnetLightAndSunblindModuleResource)
         sunblindModule.ModuleIdentifier.Value = 2 ' Sunblind Module
 

@@ -7,7 +7,7 @@ Public Class BleRoomDeviceOnIP2Tests
 
     <Fact>
     Public Sub ABleRoomDeviceDroppedOnAnIP2SheetIsBuiltAndSent()
-        Using files As New TempFolder(), session As New EmulatorGfxSession(Path.Combine("..", "..", "..", "stubs", "IP2Rest", "bin", "Debug", "IP2Rest.exe"), "--port {0} --files """ & files.Path & """", "*.IP2.dll")
+        Using files As New TempFolder(), session = EmulatorGfxSession.OnIP2StandIn(files, "*.IP2.dll")
             Dim sheet = session.App.ProjectManager.Project.Documents.OfType(Of DrawingDocument)().First()
             Dim roomDevice = CType(New IP2SmartSenseModule().Clone(), Block) ' as the drop copies the toolbox's block
             Dim value As New IP2.IP2BacnetAnalogValue()

@@ -11,8 +11,6 @@ Imports Braretix.Gpl.Model.Shapes.Blocks.IP2.SmartSense
 ''' </summary>
 Public Class SmartSenseChangeDetectionTests
 
-    Private Shared ReadOnly StandIn As String = Path.Combine("..", "..", "..", "stubs", "IP2Rest", "bin", "Debug", "IP2Rest.exe")
-
     Private Shared Function Detect(project As Project) As ChangeDetectionWorkItem
         Dim detection = IP2ChangeDetectionManager.GetOrCreateGlobalInstance(project).RequestDetection()
         detection.WaitForCompletion()
@@ -22,7 +20,7 @@ Public Class SmartSenseChangeDetectionTests
 
     <Fact>
     Public Sub ABleRoomDeviceWrittenToTheControllerShowsNoChangeUntilItsInputIsRenamedThere()
-        Using files As New TempFolder(), session As New EmulatorGfxSession(StandIn, "--port {0} --files """ & files.Path & """", "*.IP2.dll")
+        Using files As New TempFolder(), session = EmulatorGfxSession.OnIP2StandIn(files, "*.IP2.dll")
             Dim project = session.App.ProjectManager.Project
             project.Documents.OfType(Of DrawingDocument)().First().Shapes.Add(New IP2SmartSenseModule())
             ' What a synchronization writes: the module and its space temperature input.
@@ -39,7 +37,7 @@ Public Class SmartSenseChangeDetectionTests
 
     <Fact>
     Public Sub AnMBusDeviceImportedFromTheControllerIsNotWrittenThere()
-        Using files As New TempFolder(), session As New EmulatorGfxSession(StandIn, "--port {0} --files """ & files.Path & """", "*.IP2.dll")
+        Using files As New TempFolder(), session = EmulatorGfxSession.OnIP2StandIn(files, "*.IP2.dll")
             Using client = session.Client()
                 client.UploadString(session.Url & "/v2/services/gfx/mbus-device/Heat%20meter", "PUT", "{""key"":""Heat meter"",""baudrate"":2400,""addressing-mode"":""Primary"",""primary-address"":5,""polling-period"":300,""points"":{}}")
                 Dim project = session.App.ProjectManager.Project

@@ -10,7 +10,7 @@ Public Class ChangeDetectionStatusTests
 
     <Fact>
     Public Sub TheCountOfChangesOnTheControllerShowsWholeInTheStatusBar()
-        Using files As New TempFolder(), session As New EmulatorGfxSession(Path.Combine("..", "..", "..", "stubs", "IP2Rest", "bin", "Debug", "IP2Rest.exe"), "--port {0} --files """ & files.Path & """")
+        Using files As New TempFolder(), session = EmulatorGfxSession.OnIP2StandIn(files)
             Dim constant As New Shapes.Blocks.InternalConstantNumeric(1), value As New Shapes.Blocks.IP2.IP2BacnetAnalogValue()
             session.App.ProjectManager.Project.Documents.OfType(Of DrawingDocument)().First().Shapes.Add(constant)
             session.App.ProjectManager.Project.Documents.OfType(Of DrawingDocument)().First().Shapes.Add(value)
