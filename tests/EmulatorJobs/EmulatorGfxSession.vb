@@ -80,11 +80,14 @@ Public NotInheritable Class EmulatorGfxSession
         Main.Show()
         Application.DoEvents()
         If plugIns IsNot Nothing Then
-            ' Other tests register these plug-ins too: here only the extension manager's loading registers them for IP2.
+            ' Other tests register these plug-ins too: here only the extension manager's loading registers them.
             m_Registries(0).RemoveAll(Function(e) e.Item1 Is GetType(Gpl.Model.Platforms.IP2.IP2Platform))
             m_Registries(1).RemoveAll(Function(e) e.Item1 Is GetType(Gpl.UI.UIPlatforms.IP2.IP2UIPlatform))
+            Dim loaded = Directory.GetFiles(ProgramRun.Beside(""), plugIns).Select(Function(f) Path.GetFileNameWithoutExtension(f)).ToList()
+            m_Registries.ForEach(Sub(r) r.RemoveAll(Function(e) loaded.Contains(e.Item2.Assembly.GetName().Name)))
             CType(GetType(Forms.Main).GetField("m_MainUI", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(Main), GplApplication).ApplicationExtensionManager.RegisterExtensionsFromFolder(ProgramRun.Beside(""), plugIns)
             Gpl.Model.Platforms.IP2.IP2DeviceTemplateManager.Instance.ReloadTemplates()
+            Gpl.Model.Platforms.IP.IPDeviceTemplateManager.Instance.ReloadTemplates()
         End If
         For Each entry In {({"txtAddress", "127.0.0.1"}), ({"txtPort", Port.ToString()}), ({"txtUsername", "admin"}), ({"txtPassword", "admin"})}
             m_Handler.Controls.Find(entry(0), True).Single().Text = entry(1)

@@ -231,11 +231,12 @@ Public Enum ResourceMode
 
     ''' <summary>
     ''' Modes the SmartSense resources name. No file settles their values: they take the next
-    ''' multiples of 2 ^ 11.
+    ''' multiples of 2 ^ 11. OnlyOne and ShownInBOM (the BLE room device's modes) allow several
+    ''' indexes and resources, so each block takes the next free module.
     ''' </summary>
     SolidState                      = 57 * 2 ^ 11
-    OnlyOne                         = 58 * 2 ^ 11 Or InactiveAllowed
-    ShownInBOM                      = 59 * 2 ^ 11
+    OnlyOne                         = 58 * 2 ^ 11 Or InactiveAllowed Or MultipleIndexesAndResources
+    ShownInBOM                      = 59 * 2 ^ 11 Or MultipleIndexesAndResources
     BacnetMstp                      = 60 * 2 ^ 11 Or InactiveAllowed
     Modbus                          = 61 * 2 ^ 11
 

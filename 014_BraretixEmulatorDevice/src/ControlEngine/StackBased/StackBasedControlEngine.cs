@@ -58,6 +58,11 @@ namespace Braretix.Emulator.Device.ControlEngine.StackBased
             new HashSet<int> ();
 
         /// <summary>
+        /// The resource properties the program wrote (WriteResourceProperty), by resource index and property.
+        /// </summary>
+        public Dictionary<Tuple<int, int>, float> ResourcePropertyValues { get; } = new Dictionary<Tuple<int, int>, float> ();
+
+        /// <summary>
         /// Keyed first by memory element type, then by index; entries are created lazily on first
         /// read or write.
         /// </summary>

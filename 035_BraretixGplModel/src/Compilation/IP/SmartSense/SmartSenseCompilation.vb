@@ -51,23 +51,23 @@ Public Class SmartSenseCompilation
                 Case port Is oSmartSenseModule.EnabledInput
                     ' Value index 0 addresses the module itself, so module 2 gives 131072.
                     Dim iIdentifier = EncodeModuleValueIdentifier(oSmartSenseModule.Index, 0)
-                    compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & iIdentifier & " to specify the index of the SmartSense module (Shifted by 16 bits).", New IPDataParameter(iIdentifier)))
+                    compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushData, "Push " & iIdentifier & " to specify the index of the SmartSense module (Shifted by 16 bits).", New IPDataParameter(iIdentifier)))
                     compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.WriteResourceProperty, "Write the SmartSense Enable.", New LiteralParameter(269, 2)))
                     Return
 
                 Case oSmartSenseModule.IsAlarmInputPort(port) AndAlso oSmartSenseObjectResource IsNot Nothing
-                    compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & oSmartSenseObjectResource.Index & " to specify the index of the SmartSense input.", New IPDataParameter(oSmartSenseObjectResource.Index)))
+                    compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushData, "Push " & oSmartSenseObjectResource.Index & " to specify the index of the SmartSense input.", New IPDataParameter(oSmartSenseObjectResource.Index)))
                     compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.WriteResourceProperty, "Write the AlarmSetpoint of the SmartSense Input", New LiteralParameter(264, 2)))
                     Return
 
                 Case oSmartSenseModule.IsAlarmInhibitInputPort(port) AndAlso oSmartSenseObjectResource IsNot Nothing
-                    compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & oSmartSenseObjectResource.Index & " to specify the index of the SmartSense input.", New IPDataParameter(oSmartSenseObjectResource.Index)))
+                    compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushData, "Push " & oSmartSenseObjectResource.Index & " to specify the index of the SmartSense input.", New IPDataParameter(oSmartSenseObjectResource.Index)))
                     compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.WriteResourceProperty, "Writes the AlarmInhibit of the SmartSense Input", New LiteralParameter(265, 2)))
                     Return
 
                 Case oSmartSenseModule.IsValueInputPort(port) AndAlso oSmartSenseValue IsNot Nothing
                     Dim iIdentifier = EncodeModuleValueIdentifier(oSmartSenseModule.Index, oSmartSenseValue.Index)
-                    compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & iIdentifier & " to specify the SmartSense module and value.", New IPDataParameter(iIdentifier)))
+                    compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushData, "Push " & iIdentifier & " to specify the SmartSense module and value.", New IPDataParameter(iIdentifier)))
                     compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.WriteResourceProperty, "Write the value of the SmartSense value.", New LiteralParameter(267, 2)))
                     Return
 
@@ -75,7 +75,7 @@ Public Class SmartSenseCompilation
                     ' Elevation uses the fixed value index 8 and the same parameter 267 as the
                     ' value inputs. Module 1 gives 65536 + 8 = 65544.
                     Dim iIdentifier = EncodeModuleValueIdentifier(oSmartSenseModule.Index, 8)
-                    compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & iIdentifier & " to specify the SmartSense module and value.", New IPDataParameter(iIdentifier)))
+                    compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushData, "Push " & iIdentifier & " to specify the SmartSense module and value.", New IPDataParameter(iIdentifier)))
                     compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.WriteResourceProperty, "Write the value of the SmartSense value.", New LiteralParameter(267, 2)))
                     Return
 
@@ -84,68 +84,68 @@ Public Class SmartSenseCompilation
             Select Case True
 
                 Case oSmartSenseModule.IsOutputPort(port) AndAlso oSmartSenseObjectResource IsNot Nothing
-                    compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & oSmartSenseObjectResource.Index & " to specify the index of the SmartSense input.", New IPDataParameter(oSmartSenseObjectResource.Index)))
+                    compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushData, "Push " & oSmartSenseObjectResource.Index & " to specify the index of the SmartSense input.", New IPDataParameter(oSmartSenseObjectResource.Index)))
                     compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.ReadResourceProperty, "Read the value of the SmartSense Input.", New LiteralParameter(260, 2)))
                     Return
 
                 Case oSmartSenseModule.IsReliabilityOutputPort(port) AndAlso oSmartSenseObjectResource IsNot Nothing
-                    compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & oSmartSenseObjectResource.Index & " to specify the index of the SmartSense input.", New IPDataParameter(oSmartSenseObjectResource.Index)))
+                    compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushData, "Push " & oSmartSenseObjectResource.Index & " to specify the index of the SmartSense input.", New IPDataParameter(oSmartSenseObjectResource.Index)))
                     compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.ReadResourceProperty, "Read the Reliability of the SmartSense Input", New LiteralParameter(263, 2)))
                     Return
 
                 Case oSmartSenseModule.IsOutOfServiceOutputPort(port) AndAlso oSmartSenseObjectResource IsNot Nothing
-                    compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & oSmartSenseObjectResource.Index & " to specify the index of the SmartSense input.", New IPDataParameter(oSmartSenseObjectResource.Index)))
+                    compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushData, "Push " & oSmartSenseObjectResource.Index & " to specify the index of the SmartSense input.", New IPDataParameter(oSmartSenseObjectResource.Index)))
                     compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.ReadResourceProperty, "Read the StatusFlags of the SmartSense Input", New LiteralParameter(261, 2)))
                     ' Each status case reads the flags, shifts right and masks with 1, leaving a
                     ' single bit as 0 or 1. Here it is bit 3: flags 10 (binary 1010) shifted by 3
                     ' give 1, and 1 And 1 is 1.
-                    compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & 3 & " to specify the number of bits to shift.", New IPDataParameter(3)))
+                    compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushData, "Push " & 3 & " to specify the number of bits to shift.", New IPDataParameter(3)))
                     compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.BitShiftRight, "Shift the flags to read the OutOfService"))
-                    compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push 1 to mask the bit.", New IPDataParameter(1)))
+                    compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushData, "Push 1 to mask the bit.", New IPDataParameter(1)))
                     compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.BitwiseAnd, "Mask the bit."))
 
                     Return
 
                 Case oSmartSenseModule.IsFaultOutputPort(port) AndAlso oSmartSenseObjectResource IsNot Nothing
-                    compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & oSmartSenseObjectResource.Index & " to specify the index of the SmartSense input.", New IPDataParameter(oSmartSenseObjectResource.Index)))
+                    compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushData, "Push " & oSmartSenseObjectResource.Index & " to specify the index of the SmartSense input.", New IPDataParameter(oSmartSenseObjectResource.Index)))
                     compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.ReadResourceProperty, "Read the StatusFlags of the SmartSense Input", New LiteralParameter(261, 2)))
                     ' This case reads bit 1 of the status flags.
-                    compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & 1 & " to specify the number of bits to shift.", New IPDataParameter(1)))
+                    compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushData, "Push " & 1 & " to specify the number of bits to shift.", New IPDataParameter(1)))
                     compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.BitShiftRight, "Shift the flags to read the Fault"))
-                    compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push 1 to mask the bit.", New IPDataParameter(1)))
+                    compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushData, "Push 1 to mask the bit.", New IPDataParameter(1)))
                     compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.BitwiseAnd, "Mask the bit."))
                     Return
 
                 Case oSmartSenseModule.IsInAlarmOutputPort(port) AndAlso oSmartSenseObjectResource IsNot Nothing
-                    compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & oSmartSenseObjectResource.Index & " to specify the index of the SmartSense input.", New IPDataParameter(oSmartSenseObjectResource.Index)))
+                    compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushData, "Push " & oSmartSenseObjectResource.Index & " to specify the index of the SmartSense input.", New IPDataParameter(oSmartSenseObjectResource.Index)))
                     compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.ReadResourceProperty, "Read the StatusFlags of the SmartSense Input", New LiteralParameter(261, 2)))
                     ' A shift of 0 leaves the flags as read, so the mask picks bit 0 with the same
                     ' instruction sequence as the other status cases.
-                    compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & 0 & " to specify the number of bits to shift.", New IPDataParameter(0)))
+                    compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushData, "Push " & 0 & " to specify the number of bits to shift.", New IPDataParameter(0)))
                     compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.BitShiftRight, "Shift the flags to read the InAlarm"))
-                    compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push 1 to mask the bit.", New IPDataParameter(1)))
+                    compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushData, "Push 1 to mask the bit.", New IPDataParameter(1)))
                     compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.BitwiseAnd, "Mask the bit."))
                     Return
 
                 Case oSmartSenseModule.IsValueOutputPort(port) AndAlso oSmartSenseValue IsNot Nothing
                     Dim iIdentifier = EncodeModuleValueIdentifier(oSmartSenseModule.Index, oSmartSenseValue.Index)
-                    compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & iIdentifier & " to specify the SmartSense module and value.", New IPDataParameter(iIdentifier)))
+                    compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushData, "Push " & iIdentifier & " to specify the SmartSense module and value.", New IPDataParameter(iIdentifier)))
                     compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.ReadResourceProperty, "Read the value of the SmartSense value", New LiteralParameter(267, 2)))
                     Return
 
                 Case oSmartSenseModule.IsValueUpdateOutputPort(port) AndAlso oSmartSenseValue IsNot Nothing
                     Dim iIdentifier = EncodeModuleValueIdentifier(oSmartSenseModule.Index, oSmartSenseValue.Index)
-                    compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & iIdentifier & " to specify the SmartSense module and value.", New IPDataParameter(iIdentifier)))
+                    compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushData, "Push " & iIdentifier & " to specify the SmartSense module and value.", New IPDataParameter(iIdentifier)))
                     compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.ReadResourceProperty, "Read the Update of the SmartSense value", New LiteralParameter(268, 2)))
                     Return
                 Case port Is oSmartSenseModule.ReliabilityOutput
                     ' Module-level reads push the module number Index + 1, not the encoded
                     ' identifier, so index 0 pushes 1.
-                    compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & (oSmartSenseModule.Index + 1) & " to specify the SmartSense module Number.", New IPDataParameter(oSmartSenseModule.Index + 1)))
+                    compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushData, "Push " & (oSmartSenseModule.Index + 1) & " to specify the SmartSense module Number.", New IPDataParameter(oSmartSenseModule.Index + 1)))
                     compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.ReadResourceProperty, "Read the Reliability of the SmartSense module", New LiteralParameter(295, 2)))
                     Return
                 Case port Is oSmartSenseModule.NumberOutput
-                    compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & (oSmartSenseModule.Index + 1) & " to specify the SmartSense module Number.", New IPDataParameter(oSmartSenseModule.Index + 1)))
+                    compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushData, "Push " & (oSmartSenseModule.Index + 1) & " to specify the SmartSense module Number.", New IPDataParameter(oSmartSenseModule.Index + 1)))
             End Select
         End If
 

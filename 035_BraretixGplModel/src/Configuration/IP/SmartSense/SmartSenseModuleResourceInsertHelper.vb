@@ -113,6 +113,13 @@ Namespace Configuration.IP.SmartSense
                 ' nothing is copied and insertionDone stays False.
                 If (overrideConfiguration OrElse isResourceIndexFree) Then
                     Dim configurationResourceToInsert As SmartSenseConfigurationResource = moduleToInsert.GetConfigurationResource()
+                    ' A module linked to no configuration (a block dropped on a sheet makes one so) is copied
+                    ' alone: it keeps the configuration number it has, as the block it was copied from.
+                    If configurationResourceToInsert Is Nothing Then
+                        CopyModule(moduleToInsert, result)
+                        result.Save()
+                        Return New CustomProjectResourceInsertionResult(result, True)
+                    End If
 
                     'Update common elements
                     InsertConfigurationCommonObjects(configurationResourceToInsert, commonResource)
