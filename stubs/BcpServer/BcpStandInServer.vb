@@ -8,7 +8,7 @@
 ' the LON field bus services GetDeviceState (the device's state), GetDeviceTemplate (its DeviceTemplate element), ReadFtp
 ' (its DeviceFile elements by file index) and WriteFtp (kept in those elements while the stand-in runs), configuration
 ' property reads and writes (its CpValues element, by offset), network variable management data (its template's NV
-' attributes) and network variable reads and writes (an NV's value).
+' attributes), network variable reads and writes (an NV's value) and explicit messages (its Message elements' responses).
 ' A field bus request before login, or a write from a user who may not write, gets the device's BACnet error. Other
 ' field bus services are answered ServiceNotImplemented.
 Imports System.Net
@@ -156,6 +156,7 @@ Public Class BcpStandInServer
             If lonService = Lon.FieldBusServiceCode.GetNetworkVariableManagement Then Return AnswerLonNvManagement(Decode(Of Lon.GetNetworkVariableManagementRequest)(lonMembers))
             If lonService = Lon.FieldBusServiceCode.ReadNetworkVariable Then Return AnswerLonReadNv(Decode(Of Lon.ReadNetworkVariableRequest)(lonMembers))
             If lonService = Lon.FieldBusServiceCode.WriteNetworkVariable Then Return AnswerLonWriteNv(Decode(Of Lon.WriteNetworkVariableRequest)(lonMembers))
+            If lonService = Lon.FieldBusServiceCode.SendExplicitMessage Then Return AnswerLonExplicitMessage(Decode(Of Lon.SendExplicitMessageRequest)(lonMembers))
         End If
 
         Dim response As Object
@@ -259,6 +260,21 @@ Public Class BcpStandInServer
         Return LonAnswer(PduType.Response, LonWriteCpService, New Lon.WriteConfigurationPropertySuccessResponse With {
             .NetworkInterfaceName = request.NetworkInterfaceName, .DeviceHandle = request.DeviceHandle, .DeviceSubnetId = request.DeviceSubnetId,
             .DeviceNodeId = request.DeviceNodeId, .ValueResponseCode = request.Offset.Select(Function(o) Lon.FieldBusResponseCode.OK).ToArray()})
+    End Function
+
+    ''' <summary>
+    ''' A LON explicit message: the response (value, hex) of the device's Message element of that code whose request (hex) the
+    ''' message's data starts with; a device without one does not answer (the service fails).
+    ''' </summary>
+    Private Function AnswerLonExplicitMessage(request As Lon.SendExplicitMessageRequest) As Byte()
+        Dim service As Integer = Lon.FieldBusServiceCode.SendExplicitMessage
+        Dim data As Byte() = If(request.MessageData, New Byte() {})
+        Dim message As XElement = FindLonDevice(request.DeviceHandle)?.Elements("Message").FirstOrDefault(
+            Function(x) CInt(x.Attribute("code")) = request.MessageCode AndAlso data.Take(CStr(x.Attribute("request")).Length \ 2).SequenceEqual(FromHex(CStr(x.Attribute("request")))))
+        If message Is Nothing Then Return LonFailed(service)
+        Return LonAnswer(PduType.Response, service, New Lon.SendExplicitMessageSuccessResponse With {
+            .NetworkInterfaceName = request.NetworkInterfaceName, .DeviceHandle = request.DeviceHandle, .DeviceSubnetId = request.DeviceSubnetId,
+            .DeviceNodeId = request.DeviceNodeId, .MessageCode = request.MessageCode, .MessageData = FromHex(CStr(message.Attribute("value")))})
     End Function
 
     ''' <summary>The network variables of a LON device's template by index (NV elements), or Nothing for a device or index it lacks.</summary>

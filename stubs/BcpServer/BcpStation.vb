@@ -13,6 +13,8 @@
 '         <CpValues value="0314"/>                                          (a LON device's configuration value memory, hex, where its CPs sit)
 '         <DeviceFile instance="0" value="" size="24884"/>                 (size: padded with 0xFF to that length)
 '         <PrivateService number="27" value="01"/>                         (a ConfirmedPrivateTransfer's result, hex)
+'         <Message code="46" request="1700" value="1700..."/>              (a LON device's response to an explicit message of that
+'                                                                             code whose data starts with the request, hex)
 '       </Dev> </Fol> </Net>
 '     </Tree>
 '   </BcpStation>

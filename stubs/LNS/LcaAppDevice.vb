@@ -21,6 +21,8 @@ Namespace Echelon.LNS.Interop
         Public ReadOnly Property [Interface] As New LcaInterface
         Public ReadOnly Property Extensions As New LcaExtensions
         Friend ReadOnly Property Files As New Dictionary(Of Integer, Byte())
+        ''' <summary>The device's responses to explicit messages: message code, the first bytes of the request's data, the response's data.</summary>
+        Friend ReadOnly Property Messages As New List(Of Tuple(Of Integer, Byte(), Byte()))
 
         Friend Function GetFile(index As Integer) As Byte()
             Dim file As Byte() = Nothing

@@ -124,8 +124,20 @@ Namespace Echelon.LNS.Interop
             _IsEnabled = False
         End Sub
 
-        ''' <summary>The in-memory devices run no application, so a request gets no response.</summary>
+        ''' <summary>
+        ''' The in-memory devices run no application: a request gets the response its device's Message element of that code and
+        ''' request gives (as the COM library hands it: a one-based array one element longer than the response's data), else none.
+        ''' </summary>
         Public Function SendMsgWait(request As Object) As LcaDataPoint
+            Dim point As LcaDataPoint = CType(request, LcaDataPoint)
+            Dim data As Byte() = LcaDataPoint.FromComArray(point.RawValue)
+            For Each message As Tuple(Of Integer, Byte(), Byte()) In Device.Messages
+                If message.Item1 = point.MessageCode AndAlso data.Take(message.Item2.Length).SequenceEqual(message.Item2) Then
+                    Dim response As New LcaDataPoint(Nothing, Nothing) With {.MessageCode = point.MessageCode}
+                    response.RawValue = LcaDataPoint.ToComArray(message.Item3.Concat(New Byte() {0}).ToArray())
+                    Return response
+                End If
+            Next
             Throw New COMException("The device '" & Device.Name & "' did not respond.", &H80040000 Or 4141)
         End Function
     End Class

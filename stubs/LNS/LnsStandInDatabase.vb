@@ -15,6 +15,8 @@
 '                                                   (an Nv holds its own Cp elements the same way)
 '           </LonMarkObject>
 '           <Nv .../>  <MessageTag name="msg_out"/>  <File index="1" value="0102"/>  (size="n": 0xFF up to n bytes)
+'           <Message code="46" request="1700" value="1700..."/>  (the device's response to an explicit message of that code whose
+'                                                                  data starts with the request bytes, hex)
 '         </Device>
 '       </Subsystem>
 '     </Network>
@@ -79,6 +81,9 @@ Namespace Echelon.LNS.Interop
                 .State = CShort(Number(element, "state", 4)),
                 .HasBeenCommissioned = Text(element, "commissioned") = "true"}
             LoadInterface(element, device.Interface)
+            For Each message As XElement In element.Elements("Message")
+                device.Messages.Add(Tuple.Create(Number(message, "code"), FromHex(Text(message, "request")), Bytes(message)))
+            Next
             For Each file As XElement In element.Elements("File")
                 ' A size longer than the value: 0xFF up to that length (blank flash, where nothing was written yet).
                 Dim content As Byte() = Bytes(file)
@@ -174,7 +179,10 @@ Namespace Echelon.LNS.Interop
         End Function
 
         Private Shared Function Bytes(element As XElement) As Byte()
-            Dim hex As String = Text(element, "value")
+            Return FromHex(Text(element, "value"))
+        End Function
+
+        Private Shared Function FromHex(hex As String) As Byte()
             Dim result(hex.Length \ 2 - 1) As Byte
             For i As Integer = 0 To result.Length - 1
                 result(i) = Byte.Parse(hex.Substring(i * 2, 2), NumberStyles.HexNumber)

@@ -57,8 +57,8 @@ Namespace UIPlatforms
             TrendLogManager.HorizontalAxis.Add(New DateTimeHorizontalAxisInfo(TrendLogManager, horizontalAxisName(0), System.Drawing.Color.Green, Font, DateTime, DateTime.AddMinutes(4)) With {.BaseDisplayName = "Time", .GroupName = "H"})
             TrendLogManager.HorizontalAxis.Add(New DateTimeHorizontalAxisInfo(TrendLogManager, horizontalAxisName(2), colors(2), Font, DateTime, DateTime.AddMinutes(4)) With {.BaseDisplayName = "Time", .GroupName = "H"})
             ' declare the Y axys
-            TrendLogManager.VerticalAxis.Add(New NumericVerticalAxisInfo(TrendLogManager, "Value", System.Drawing.Color.Green, Font, -100, 100) With {.GroupName = ""})
-            TrendLogManager.VerticalAxis.Add(New NumericVerticalAxisInfo(TrendLogManager, "%", colors(2), Font, -1, 101) With {.GroupName = ""})
+            TrendLogManager.VerticalAxis.Add(New NumericVerticalAxisInfo(TrendLogManager, "Value", System.Drawing.Color.Green, Font, -100, 200) With {.GroupName = ""})
+            TrendLogManager.VerticalAxis.Add(New NumericVerticalAxisInfo(TrendLogManager, "%", colors(2), Font, -1, 102) With {.GroupName = ""})
             TrendLogManager.MaximumCount = 10000
             TrendLogManager.MultipleVerticalAxisPaint = False
 
@@ -133,6 +133,11 @@ Namespace UIPlatforms
         Protected Overrides Sub CreateToolbarSettingMenu()
             Dim settingMenu As PopupMenuTool = MenuGenerator.CreateToolBarMenu(Nothing, "Setting", "Setting", TrendLogManager.GetImage(ActionIcon.Setting), False)
             settingMenu.InstanceProps.IsFirstInGroup = True
+            ' The window's own tools the menu names below, made first as the base form makes its tools.
+            MenuGenerator.AddStateButtonTool(Nothing, BackgroundOperation.AutoSizeTime, "Auto Size Time", Shortcut.None, False)
+            MenuGenerator.AddStateButtonTool(Nothing, BackgroundOperation.AutoScrollX, "Auto Scroll X", Shortcut.None, False)
+            MenuGenerator.AddStateButtonTool(Nothing, BackgroundOperation.ShowMaximumValue, "Show Maximum Value", Shortcut.None, False)
+            MenuGenerator.AddStateButtonTool(Nothing, BackgroundOperation.ShowMinimumValue, "Show Minimum Value", Shortcut.None, False)
             settingMenu.Tools.AddTool("Configure")
             settingMenu.Tools.AddTool("Setpoint")
             settingMenu.Tools.AddTool(MenuGenerator.GetKeyValue(BackgroundOperation.AutoSizeTime)).InstanceProps.IsFirstInGroup = True

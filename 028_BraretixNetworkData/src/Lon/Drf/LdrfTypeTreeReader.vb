@@ -270,8 +270,7 @@ Namespace Lon.Drf
             ' minimum = 0 and maximum = (2^bitCount)-1!
 
             ' Create a new instance of BitFieldTreeNode.
-            node = New BitFieldTreeNode(parentNode, nodeInfo, minimum, maximum, bitCount, bitOffset, _
-                enumType, CBool(IIf(sign = 0, False, True)), enumIndex, bitsIntType)
+            node = New BitFieldTreeNode(parentNode, nodeInfo, minimum, maximum, 1, 0, 0, sign <> 0, bitOffset, bitCount)
             ' Every leaf builder here starts the node at its minimum value.
             node.AssignMinimumValue()
 

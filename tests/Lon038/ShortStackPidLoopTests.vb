@@ -1,0 +1,158 @@
+Imports System.Reflection
+Imports System.Windows.Forms
+Imports Braretix.Gpl.Model.Configuration.ShortStack
+Imports Braretix.Gpl.Model.Shapes.Blocks.ShortStack
+Imports Braretix.Gpl.UI
+Imports Braretix.Gpl.UI.Startup
+Imports Braretix.Gpl.UI.UIPlatforms.Common.Configuration.ObjectTree
+Imports Braretix.Network.Win.ObjectTree
+Imports Braretix.Plugin
+
+''' <summary>
+''' PID loops on the stand-ins' ShortStack controller (Controller2): two loops placed on the sheet take loops 1 and 2 and
+''' build; a loop's parameters changed from the "Pid Values" viewer's Configure... (its UCPTpidParameters of the
+''' controller's UNVT_pid_parameters type) are written to the device and read back; the viewer's View Trend Log... opens the
+''' loop's monitoring window, whose first window holds the loop's input, setpoint and output.
+''' </summary>
+Public Class ShortStackPidLoopTests
+
+    <Fact>
+    Public Sub TwoPidLoopsLandAndBuildAndTheirParametersAreWrittenToTheDeviceAndReadBack()
+        Dim port As Integer
+        Dim standIn = StartBcpStandIn(port, "LonStandIn.xml")
+        Try
+            GfxLonBuildTests.WithGfxOn("Controller2", LonWorksAX(port),
+                Sub(app, main, dialogs)
+                    Dim loops = PlaceTwoLoops(app)
+                    Dim built = app.CompileProject(False, False, True)
+                    Application.DoEvents()
+                    Assert.True(built, If(built, "", String.Join(Environment.NewLine, app.DevicePlatform.Compiler.Output.Errors.Select(Function(e) e.Message))))
+
+                    Dim viewer = PidValues(app)
+                    Dim row = viewer.Rows.Cast(Of DataGridViewRow)().Single(Function(r) CType(r.Tag, UIPlatforms.ResourceViewers.ResourceWrapper).Resource Is loops(1))
+                    viewer.ClearSelection()
+                    row.Selected = True
+                    Dim failure As Exception = Nothing
+                    Dim poll As New Timer() With {.Interval = 100}
+                    AddHandler poll.Tick,
+                        Sub()
+                            Dim tree = Application.OpenForms.OfType(Of ObjectTreeDisplayer)().FirstOrDefault(Function(f) f.Visible)
+                            If tree Is Nothing Then Return
+                            poll.Stop()
+                            Try
+                                Dim pid = CType(AllObjects(tree.TreeManager.DisplayableObjects).OfType(Of DisplayableResource)().Single(Function(d) d.Resource Is loops(1)).Resource, ShortStackPidResource)
+                                pid.ProportionalBand.Value = 6.5
+                                pid.IntegralTime.Value = 120
+                                pid.ReverseAction.Value = True
+                                CType(tree.Controls.Find("btnOK", True).Single(), Button).PerformClick()
+                                Application.DoEvents()
+                            Catch ex As Exception
+                                failure = ex
+                            Finally
+                                If tree.Visible Then CType(tree.Controls.Find("btnCancel", True).Single(), Button).PerformClick()
+                            End Try
+                        End Sub
+                    poll.Start()
+                    viewer.GetType().GetMethod("OnContextMenuToolClicked", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(viewer, {viewer.GetContextMenuItem("Configure")})
+                    poll.Dispose()
+                    WaitForTasks(app)
+                    Assert.Null(failure)
+                    Assert.Empty(dialogs)
+
+                    ' Read back from the device over what the project holds.
+                    loops(1).ProportionalBand.Value = 1
+                    loops(1).IntegralTime.Value = 1
+                    loops(1).ReverseAction.Value = False
+                    loops(1).ReadConfigurationFromDevice(app.DevicePlatform)
+                    Assert.Equal(6.5, CDbl(loops(1).ProportionalBand.Value))
+                    Assert.Equal(120.0, CDbl(loops(1).IntegralTime.Value))
+                    Assert.True(CBool(loops(1).ReverseAction.Value))
+                    Assert.Equal("6.5", row.Cells.Cast(Of DataGridViewCell)().Single(Function(c) c.OwningColumn.HeaderText = "Proportional Band").FormattedValue)
+                End Sub)
+        Finally
+            standIn.Kill()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub APidLoopsMonitoringWindowReopenedWithAutoRangeSavedOffShowsTheLoopsValuesInItsFirstWindow()
+        GfxLonBuildTests.WithGfxOn("Controller2", Nothing,
+            Sub(app, main, dialogs)
+                Dim loops = PlaceTwoLoops(app)
+                Dim viewer = PidValues(app)
+                viewer.ClearSelection()
+                viewer.Rows.Cast(Of DataGridViewRow)().Single(Function(r) CType(r.Tag, UIPlatforms.ResourceViewers.ResourceWrapper).Resource Is loops(0)).Selected = True
+                Dim monitor = Function()
+                                  viewer.GetType().GetMethod("OnContextMenuToolClicked", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(viewer, {viewer.GetContextMenuItem("PidMonitor")}) ' View Trend Log...
+                                  Return Application.OpenForms.OfType(Of UIPlatforms.PidMonitoringForm)().Single()
+                              End Function
+                Dim first = monitor()
+                first.TrendLogManager.AutoRange = False ' Auto Range unchecked, kept when the window closes
+                first.Close()
+                Application.DoEvents()
+                Dim window = monitor()
+                Try
+                    Assert.False(window.TrendLogManager.AutoRange)
+                    Dim series = window.TrendLogManager.Series
+                    Dim waited = Stopwatch.StartNew()
+                    While series.ItemByName("Output").Count = 0 AndAlso waited.ElapsedMilliseconds < 10000
+                        Application.DoEvents() ' the window reads the loop's data once a second
+                    End While
+                    Assert.Equal(20.5F, series.ItemByName("Input")(0).Y)
+                    Assert.Equal(21.0F, series.ItemByName("Setpoint")(0).Y)
+                    Assert.Equal(35.0F, series.ItemByName("Output")(0).Y)
+                    ' Each value is drawn within the chart's plot area, on its series' axis.
+                    Dim bounds = window.TrendLogManager.TargetBounds
+                    For Each name In {"Input", "Setpoint", "Output"}
+                        Dim axis = window.TrendLogManager.VerticalAxis.ItemByName(If(name = "Output", "%", "Value"))
+                        Assert.InRange(axis.MappingInfo.SourceToTarget(series.ItemByName(name)(0).Y), bounds.Top, bounds.Bottom)
+                    Next
+                Finally
+                    window.Close()
+                End Try
+            End Sub)
+    End Sub
+
+    ''' <summary>Two Pid Loop blocks placed on the first sheet, each controlling a network variable output from two network variable inputs (input and setpoint), with the loops they take.</summary>
+    Private Shared Function PlaceTwoLoops(app As GplApplication) As List(Of ShortStackPidResource)
+        Dim sheet = app.ProjectManager.Project.Documents.OfType(Of Braretix.Gpl.Model.DrawingDocument)().First()
+        Dim blocks = {New ShortStackPidLoop(), New ShortStackPidLoop()}
+        For Each block In blocks
+            Dim input As New ShortStackNetworkVariableInput(), setpoint As New ShortStackNetworkVariableInput(), output As New ShortStackNetworkVariableOutput()
+            For Each shape As Braretix.Gpl.Model.Shapes.Blocks.Block In {input, setpoint, block, output}
+                sheet.Shapes.Add(shape)
+            Next
+            Braretix.Gpl.Model.Shapes.Blocks.Block.CreateLink(input.OutputPorts(0), block.InputPorts("Input"))
+            Braretix.Gpl.Model.Shapes.Blocks.Block.CreateLink(setpoint.OutputPorts(0), block.InputPorts("Setpoint"))
+            Braretix.Gpl.Model.Shapes.Blocks.Block.CreateLink(block.OutputPorts("Output"), output.InputPorts(0))
+        Next
+        Application.DoEvents()
+        Dim loops = blocks.Select(Function(b) CType(b.IndexProperty.Resource, ShortStackPidResource)).ToList()
+        Assert.Equal({0, 1}, loops.Select(Function(l) l.Index))
+        Return loops
+    End Function
+
+    Private Shared Function PidValues(app As GplApplication) As UIPlatforms.ResourceViewers.ResourceViewGrid
+        Return app.ResourcesViewer.ResourceViewers.OfType(Of UIPlatforms.ResourceViewers.ResourceViewGrid)().Single(Function(v) v.ViewerName = "Pid Values")
+    End Function
+
+    Private Shared Sub WaitForTasks(app As GplApplication)
+        Dim tasks = app.ProjectManager.Project.TaskManager
+        Dim waited = Stopwatch.StartNew()
+        While tasks.IsProcessingTasks AndAlso waited.ElapsedMilliseconds < 20000
+            Application.DoEvents()
+        End While
+    End Sub
+
+    Private Shared Function LonWorksAX(port As Integer) As Func(Of IDirectConnectionHandler)
+        Return Function()
+                   Dim handler As New LonAXConnectionHandler()
+                   CType(handler, IDirectConnectionHandler).Initialize()
+                   For Each entry In {({"txtAddress", "127.0.0.1"}), ({"txtPort", port.ToString()}), ({"txtUsername", "admin"}), ({"txtPassword", "admin"})}
+                       handler.Controls.Find(entry(0), True).Single().Text = entry(1)
+                   Next
+                   Return handler
+               End Function
+    End Function
+
+End Class
