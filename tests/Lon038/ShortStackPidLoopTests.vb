@@ -4,15 +4,13 @@ Imports Braretix.Gpl.Model.Configuration.ShortStack
 Imports Braretix.Gpl.Model.Shapes.Blocks.ShortStack
 Imports Braretix.Gpl.UI
 Imports Braretix.Gpl.UI.Startup
-Imports Braretix.Gpl.UI.UIPlatforms.Common.Configuration.ObjectTree
-Imports Braretix.Network.Win.ObjectTree
 Imports Braretix.Plugin
 
 ''' <summary>
 ''' PID loops on the stand-ins' ShortStack controller (Controller2): two loops placed on the sheet take loops 1 and 2 and
-''' build; a loop's parameters changed from the "Pid Values" viewer's Configure... (its UCPTpidParameters of the
-''' controller's UNVT_pid_parameters type) are written to the device and read back; the viewer's View Trend Log... opens the
-''' loop's monitoring window, whose first window holds the loop's input, setpoint and output.
+''' build; the "Pid Values" viewer's View Trend Log... opens a loop's monitoring window, whose Pid Loop Configuration Apply
+''' writes the loop's parameters (its UCPTpidParameters, of the controller's UNVT_pid_parameters type) to the device, where
+''' they are read back, and whose first window holds the loop's input, setpoint and output.
 ''' </summary>
 Public Class ShortStackPidLoopTests
 
@@ -29,34 +27,18 @@ Public Class ShortStackPidLoopTests
                     Assert.True(built, If(built, "", String.Join(Environment.NewLine, app.DevicePlatform.Compiler.Output.Errors.Select(Function(e) e.Message))))
 
                     Dim viewer = PidValues(app)
-                    Dim row = viewer.Rows.Cast(Of DataGridViewRow)().Single(Function(r) CType(r.Tag, UIPlatforms.ResourceViewers.ResourceWrapper).Resource Is loops(1))
-                    viewer.ClearSelection()
-                    row.Selected = True
-                    Dim failure As Exception = Nothing
-                    Dim poll As New Timer() With {.Interval = 100}
-                    AddHandler poll.Tick,
-                        Sub()
-                            Dim tree = Application.OpenForms.OfType(Of ObjectTreeDisplayer)().FirstOrDefault(Function(f) f.Visible)
-                            If tree Is Nothing Then Return
-                            poll.Stop()
-                            Try
-                                Dim pid = CType(AllObjects(tree.TreeManager.DisplayableObjects).OfType(Of DisplayableResource)().Single(Function(d) d.Resource Is loops(1)).Resource, ShortStackPidResource)
-                                pid.ProportionalBand.Value = 6.5
-                                pid.IntegralTime.Value = 120
-                                pid.ReverseAction.Value = True
-                                CType(tree.Controls.Find("btnOK", True).Single(), Button).PerformClick()
-                                Application.DoEvents()
-                            Catch ex As Exception
-                                failure = ex
-                            Finally
-                                If tree.Visible Then CType(tree.Controls.Find("btnCancel", True).Single(), Button).PerformClick()
-                            End Try
-                        End Sub
-                    poll.Start()
-                    viewer.GetType().GetMethod("OnContextMenuToolClicked", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(viewer, {viewer.GetContextMenuItem("Configure")})
-                    poll.Dispose()
-                    WaitForTasks(app)
-                    Assert.Null(failure)
+                    Dim row = SelectRow(viewer, loops(1))
+                    Dim window = OpenMonitor(viewer)
+                    Try
+                        ' The window's Pid Loop Configuration, bound to the loop, then its Apply.
+                        loops(1).ProportionalBand.Value = 6.5
+                        loops(1).IntegralTime.Value = 120
+                        loops(1).ReverseAction.Value = True
+                        CType(window.Controls.Find("Button1", True).Single(), Button).PerformClick()
+                        WaitForTasks(app)
+                    Finally
+                        window.Close()
+                    End Try
                     Assert.Empty(dialogs)
 
                     ' Read back from the device over what the project holds.
@@ -80,17 +62,12 @@ Public Class ShortStackPidLoopTests
             Sub(app, main, dialogs)
                 Dim loops = PlaceTwoLoops(app)
                 Dim viewer = PidValues(app)
-                viewer.ClearSelection()
-                viewer.Rows.Cast(Of DataGridViewRow)().Single(Function(r) CType(r.Tag, UIPlatforms.ResourceViewers.ResourceWrapper).Resource Is loops(0)).Selected = True
-                Dim monitor = Function()
-                                  viewer.GetType().GetMethod("OnContextMenuToolClicked", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(viewer, {viewer.GetContextMenuItem("PidMonitor")}) ' View Trend Log...
-                                  Return Application.OpenForms.OfType(Of UIPlatforms.PidMonitoringForm)().Single()
-                              End Function
-                Dim first = monitor()
+                SelectRow(viewer, loops(0))
+                Dim first = OpenMonitor(viewer)
                 first.TrendLogManager.AutoRange = False ' Auto Range unchecked, kept when the window closes
                 first.Close()
                 Application.DoEvents()
-                Dim window = monitor()
+                Dim window = OpenMonitor(viewer)
                 Try
                     Assert.False(window.TrendLogManager.AutoRange)
                     Dim series = window.TrendLogManager.Series
@@ -134,6 +111,19 @@ Public Class ShortStackPidLoopTests
 
     Private Shared Function PidValues(app As GplApplication) As UIPlatforms.ResourceViewers.ResourceViewGrid
         Return app.ResourcesViewer.ResourceViewers.OfType(Of UIPlatforms.ResourceViewers.ResourceViewGrid)().Single(Function(v) v.ViewerName = "Pid Values")
+    End Function
+
+    Private Shared Function SelectRow(viewer As UIPlatforms.ResourceViewers.ResourceViewGrid, pid As ShortStackPidResource) As DataGridViewRow
+        Dim row = viewer.Rows.Cast(Of DataGridViewRow)().Single(Function(r) CType(r.Tag, UIPlatforms.ResourceViewers.ResourceWrapper).Resource Is pid)
+        viewer.ClearSelection()
+        row.Selected = True
+        Return row
+    End Function
+
+    ''' <summary>The selected row's View Trend Log...: the loop's monitoring window.</summary>
+    Private Shared Function OpenMonitor(viewer As UIPlatforms.ResourceViewers.ResourceViewGrid) As UIPlatforms.PidMonitoringForm
+        viewer.GetType().GetMethod("OnContextMenuToolClicked", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(viewer, {viewer.GetContextMenuItem("PidMonitor")})
+        Return Application.OpenForms.OfType(Of UIPlatforms.PidMonitoringForm)().Single()
     End Function
 
     Private Shared Sub WaitForTasks(app As GplApplication)
