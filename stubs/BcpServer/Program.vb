@@ -11,7 +11,8 @@ Public Module Program
         For i As Integer = 0 To args.Length - 2 Step 2
             Select Case args(i)
                 Case "--port" : port = Integer.Parse(args(i + 1))
-                Case "--station" : stationFile = args(i + 1)
+                ' A station the current folder does not hold is looked for beside the program, where the samples are.
+                Case "--station" : stationFile = If(IO.File.Exists(args(i + 1)), args(i + 1), IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, args(i + 1)))
                 Case Else
                     Console.Error.WriteLine("usage: BcpServer [--port N] [--station FILE]")
                     Return 2
