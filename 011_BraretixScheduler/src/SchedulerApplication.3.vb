@@ -103,6 +103,8 @@ Partial Public Class SchedulerApplication
                 CreatePlatForm()
                 UpdateConnectionStatus(True)
                 InitializeControlType()
+                ' A device change may keep the control type: the new platform's menus (File > Remove) are set again here.
+                ResetEnumItemsVisibilities(ControlType)
                 If Device IsNot Nothing AndAlso PlatForm IsNot Nothing Then
                     BooleanEnumModifiable = PlatForm.IsBooleanEnumModiable
                     EnumModifiable = PlatForm.IsEnumModiable

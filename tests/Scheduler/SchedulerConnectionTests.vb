@@ -82,4 +82,35 @@ Public Class SchedulerConnectionTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub FileRemoveIsOfferedForTheDeviceConnectedToAndNotForTheOneBefore()
+        ' BACnet AX, then LNS (a LON device, whose schedules are not removable), then BACnet AX again, as File > Connect To Server
+        ' changes the device while the Weekly Schedule view stays.
+        Dim port As Integer
+        Dim standIn = StartBcpStandIn(port)
+        Braretix.Scheduler.SchedulerApplicationRuntimeManager.InitializeDll(New String() {}, True)
+        Try
+            Using form As New Braretix.Scheduler.Main()
+                form.Show()
+                System.Windows.Forms.Application.DoEvents()
+                Dim app = Braretix.Scheduler.SchedulerApplication.Instance
+                Dim bacnet = ObjectServerCreator.CreateAndOpenBacnetObjectServer(New Dictionary(Of String, String) From {
+                    {"serverendpoint", "localhost:" & port}, {"autoloadnetworktree", "True"}, {"username", "admin"}, {"password", "admin"}, {"directconnection", "True"}})
+                Dim lns = ObjectServerCreator.CreateAndOpenLnsObjectServer(New Dictionary(Of String, String) From {{"network", "StandInNetwork"}})
+                Dim remove = app.ToolBarsManager.Tools(Braretix.Scheduler.UI.Enums.FileMenu.Remove.ToString()).SharedProps
+                app.ConnectToDevice(DirectCast(bacnet.Server, BacnetObjectServer).Networks("BACnet").DeviceFolders("Floor 1").Devices("Controller1"), False, False, False)
+                Assert.True(remove.Visible)
+                app.ConnectToDevice(CType(lns.Network, Braretix.Network.Data.Lon.LonNetwork).DeviceFolders("Building").DeviceFolders("Floor 1").Devices("Controller2"), False, False, False)
+                Assert.False(remove.Visible)
+                app.ConnectToDevice(DirectCast(bacnet.Server, BacnetObjectServer).Networks("BACnet").DeviceFolders("Floor 1").Devices("Controller1"), False, False, False)
+                Assert.True(remove.Visible)
+                lns.Server.CloseConnection()
+                bacnet.Server.CloseConnection()
+            End Using
+        Finally
+            Braretix.Scheduler.SchedulerApplication.Instance?.Dispose()
+            standIn.Kill()
+        End Try
+    End Sub
+
 End Class
