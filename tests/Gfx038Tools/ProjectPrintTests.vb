@@ -42,4 +42,31 @@ Public Class ProjectPrintTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub PrintProjectPrintsATextDocumentAfterASheetAsItPrintsAlone()
+        Using main As New Forms.Main(), folder As New TempFolder()
+            main.Show()
+            Application.DoEvents()
+            Dim app = CType(GetType(Forms.Main).GetField("m_MainUI", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(main), GplApplication)
+            app.CreateNewProject(False)
+            Dim text As New TextDocument("Notes")
+            Using box As New RichTextBox() With {.Text = "Plant notes" & vbLf & "Last line."}
+                text.Text = box.Rtf ' as the text document's view keeps it
+            End Using
+            Dim printer As New Printing.ProjectPrinter() With {.PrinterSettings = app.DefaultPrintDocument.PrinterSettings, .PageSettings = app.DefaultPrintDocument.DefaultPageSettings}
+            ' Print Project's job (its documents' printers joined in one print document) on the machine's printer, its
+            ' PostScript kept in a file: the text of its last page as Mono's printer page places it.
+            Dim lastText = Function(documents As IDocument()) As String
+                               Dim job As New Printing.MultiPrintDocument(CType(GetType(Printing.ProjectPrinter).GetMethod("SetupPrintDocuments", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(printer, {documents}), PrintDocument()))
+                               job.PrinterSettings.PrintToFile = True
+                               job.PrinterSettings.PrintFileName = Path.Combine(folder.Path, documents.Length & ".ps")
+                               job.Print()
+                               Dim pages = File.ReadAllText(job.PrinterSettings.PrintFileName).Split({"%%Page:"}, StringSplitOptions.None)
+                               Return pages.Last().Split({vbLf}, StringSplitOptions.None).First(Function(l) l.EndsWith(" Tm"))
+                           End Function
+            ' The text's size and place on the paper (its text matrix), after the sheet's page as on a page of its own.
+            Assert.Equal(lastText({text}), lastText({app.ProjectManager.Project.Documents.OfType(Of DrawingDocument)().First(), text}))
+        End Using
+    End Sub
+
 End Class

@@ -124,6 +124,8 @@ Namespace Controls
             If pos.ToInt32() <= m_CurrentCharacter Then
                 Dim area As RectangleF = e.MarginBounds
                 If e.Graphics.VisibleClipBounds.IsEmpty Then
+                    ' Mono's job keeps one graphics for all its pages: a sheet printed before (Print Project) left its scale there.
+                    e.Graphics.ResetTransform()
                     e.Graphics.PageUnit = GraphicsUnit.Point
                     area = New RectangleF(area.X * 0.72F, area.Y * 0.72F, area.Width * 0.72F, area.Height * 0.72F)
                 End If
