@@ -1415,12 +1415,16 @@ Namespace Infragistics.Win.UltraWinTree
             MyBase.EndUpdate()
         End Sub
 
+        ''' <summary>Sorts inside an update: Mono's tree numbers its rows again from the node before one it takes out, which
+        ''' in a closed group keeps a stale row, so the nodes after that group took rows from the top again.</summary>
         Public Sub RefreshSort()
             If Sorted Then Sort()
             Dim active = ActiveNode
             m_Activating = True
             Try
+                BeginUpdate()
                 Nodes.SortAll()
+                EndUpdate()
                 If active IsNot Nothing AndAlso SelectedNode IsNot active Then SelectedNode = active
             Finally
                 m_Activating = False

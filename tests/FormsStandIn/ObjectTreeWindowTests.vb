@@ -57,4 +57,43 @@ Public Class ObjectTreeWindowTests
         End Using
     End Sub
 
+    ''' <summary>A group whose children the tree orders by name.</summary>
+    Private Class SortedGroup
+        Inherits Group
+        Implements IDisplayableObjectSortComparisonProvider
+        Public ReadOnly Property Comparison As Comparison(Of IDisplayableObject) Implements IDisplayableObjectSortComparisonProvider.Comparison
+            Get
+                Return Function(a, b) String.Compare(CType(a, Named).Name, CType(b, Named).Name)
+            End Get
+        End Property
+    End Class
+
+    Private Class Named
+        Inherits Group
+        Public Property Name As String
+    End Class
+
+    <Fact>
+    Public Sub AtTheFirstShowTheGroupsAfterACollapsedGroupSortedThenKeepTheirOwnRows()
+        Dim manager As New Manager()
+        For i = 1 To 6
+            manager.DisplayableObjects.Add(If(i = 3, New SortedGroup(), New Group()))
+        Next
+        For Each name In {"B", "A"}
+            manager.DisplayableObjects(2).DisplayableObjects.Add(New Named() With {.Name = name})
+        Next
+        Dim selected As New Group()
+        manager.DisplayableObjects(0).DisplayableObjects.Add(selected)
+        manager.SelectedObjects.Add(selected)
+        Using tree As New ObjectTreeDisplayer() With {.Size = New System.Drawing.Size(500, 300)}
+            tree.TreeManager = manager
+            tree.Show()
+            Application.DoEvents()
+            Dim rows = CType(tree.Controls.Find("utvObjects", True).Single(), Infragistics.Win.UltraWinTree.UltraTree).Nodes.Select(Function(n) n.Bounds.Y).ToList()
+            ' The first group is open on its one child; the sorted group stays closed.
+            Dim row = rows(2) - rows(1)
+            Assert.Equal({0, 2, 3, 4, 5, 6}.Select(Function(r) rows(0) + r * row), rows)
+        End Using
+    End Sub
+
 End Class
