@@ -1260,6 +1260,16 @@ Namespace Infragistics.Win.UltraWinToolbars
         Private ReadOnly m_Strips As New List(Of ToolStrip)
         Private ReadOnly m_ContextMenus As New Dictionary(Of Control, String)
 
+        ''' <summary>The menu bar the manager makes. Mono keeps a menu bar whose menu was closed with Escape as the strip that takes the next
+        ''' key or click, and asks it for its handle then; disposed (its window closed), it lets go of them first.</summary>
+        Private Class ManagerMenuStrip
+            Inherits MenuStrip
+            Protected Overrides Sub Dispose(disposing As Boolean)
+                GetType(ToolStrip).GetProperty("KeyboardActive", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic)?.SetValue(Me, False)
+                MyBase.Dispose(disposing)
+            End Sub
+        End Class
+
         Public Sub New()
             Tools = New ToolsCollection(Me)
             Tools.m_Manager = Me
@@ -1409,7 +1419,7 @@ Namespace Infragistics.Win.UltraWinToolbars
             Dim stripsTop As New List(Of ToolStrip)
             For Each tb In Toolbars.OrderByDescending(Function(x) x.DockedRow)
                 Dim area = FindDockArea(If(tb.DockedPosition = DockedPosition.Floating, DockedPosition.Top, tb.DockedPosition))
-                Dim strip As ToolStrip = If(tb.IsMainMenuBar, New MenuStrip(), New ToolStrip())
+                Dim strip As ToolStrip = If(tb.IsMainMenuBar, New ManagerMenuStrip(), New ToolStrip())
                 strip.Text = tb.Text
                 strip.Visible = tb.Visible
                 strip.GripStyle = ToolStripGripStyle.Hidden
@@ -1428,7 +1438,7 @@ Namespace Infragistics.Win.UltraWinToolbars
             Next
 
             If Ribbon.Visible Then
-                m_Menu = New MenuStrip() With {.Dock = DockStyle.Top, .Text = "Ribbon"}
+                m_Menu = New ManagerMenuStrip() With {.Dock = DockStyle.Top, .Text = "Ribbon"}
                 Dim am = Ribbon.ApplicationMenu
                 If am.ToolAreaLeft.Tools.Count + am.ToolAreaRight.Tools.Count + am.FooterToolbar.Tools.Count > 0 Then
                     Dim file As New ToolStripMenuItem(Ribbon.FileMenuButtonCaption)

@@ -80,6 +80,35 @@ Public Class GfxWizardTrendTests
     End Sub
 
     <Fact>
+    Public Sub ALiveTrendLogWindowClosedAfterItsMenuWasLeftWithEscapeLeavesNoDisposedMenuBarToTheNextClick()
+        WithController1(
+            Sub(main, app)
+                Dim block As New Shapes.Blocks.LiveTrendLog()
+                Dim sheet = CType(app.ProjectManager.Project.Documents(0), DrawingDocument)
+                sheet.Shapes.Add(block)
+                app.UIPlatform.GetType().GetMethod("OnViewLiveTrendLog", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(app.UIPlatform, {Nothing, block})
+                Application.DoEvents()
+                Dim trendLog = Application.OpenForms.OfType(Of Forms.TrendLogView)().Single()
+                Dim menuBar = trendLog.MainMenuStrip
+                Dim tools = menuBar.Items.OfType(Of ToolStripMenuItem)().Single(Function(i) i.Text = "Tools")
+                ' The strip Mono's message loop hands the next key or click to (and asks for its handle).
+                Dim keyboardCapture = Function() CType(GetType(Application).GetProperty("KeyboardCapture", BindingFlags.Static Or BindingFlags.NonPublic).GetValue(Nothing), Control)
+                Dim at As New MouseEventArgs(MouseButtons.Left, 1, tools.Bounds.X + 4, tools.Bounds.Y + 4, 0)
+                For Each handler In {"OnMouseMove", "OnMouseDown", "OnMouseUp"} ' a click on Tools
+                    GetType(ToolStrip).GetMethod(handler, BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(menuBar, {at})
+                Next
+                keyboardCapture().PreProcessControlMessage(Message.Create(keyboardCapture().Handle, &H100, CType(Keys.Escape, IntPtr), IntPtr.Zero)) ' then Escape
+                Assert.Same(menuBar, keyboardCapture())
+
+                sheet.Shapes.Remove(block) ' closes its window
+                Application.DoEvents()
+
+                Assert.True(trendLog.IsDisposed)
+                Assert.True(keyboardCapture() Is Nothing OrElse Not keyboardCapture().IsDisposed)
+            End Sub)
+    End Sub
+
+    <Fact>
     Public Sub AfterAReconnectTheResourcesViewerShowsTheNewProjectsResources()
         WithController1(
             Sub(main, app)
