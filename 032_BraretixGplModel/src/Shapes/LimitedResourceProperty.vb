@@ -144,6 +144,8 @@ Namespace Shapes
 
         Public Property ResourceIndex() As Integer
             Get
+                ' A property linked to another (a block's index inside a toolbox block) holds the resource that one holds.
+                If m_ResourceIndex < 0 AndAlso TypeOf LinkSource Is LimitedResourceProperty Then Return DirectCast(LinkSource, LimitedResourceProperty).ResourceIndex
                 Return m_ResourceIndex
             End Get
 
@@ -158,6 +160,17 @@ Namespace Shapes
                     Return Nothing
                 End If
                 Return Owner.Project.ResourceManager.GetResourceInfo(Me.ResourceType, Me.ResourceIndex)
+            End Get
+        End Property
+
+        ''' <summary>
+        ''' The user the resource is held for: the block inside a toolbox block whose index is linked to this property and
+        ''' whose content the resource drives (it stands for the resource, which takes its name), else the owner.
+        ''' </summary>
+        Private ReadOnly Property ResourceUser As IResourceUser
+            Get
+                Dim inner = LinkedProperties.Select(Function(p) p.Owner).OfType(Of IResourceDrivenContent)().FirstOrDefault()
+                Return If(TryCast(inner, IResourceUser), Owner)
             End Get
         End Property
 
@@ -320,7 +333,7 @@ Namespace Shapes
                     ElseIf Me.Index >= 0 Then
                         ' Both indexes were saved, so the saved resource index is registered
                         ' directly. The result of the call is not checked.
-                        Owner.Document.Project.ResourceManager.AcquireResourceIndex(Me.ResourceType, Me.ResourceIndex, Owner)
+                        Owner.Document.Project.ResourceManager.AcquireResourceIndex(Me.ResourceType, Me.ResourceIndex, ResourceUser)
                     Else
                         ' With no index and AutoAssign off, the property stays without a resource.
                         If AutoAssign Then
@@ -379,7 +392,7 @@ Namespace Shapes
 
             If currentlyEnabled Then
                 'Release current index of the resource.
-                Owner.Document.Project.ResourceManager.ReleaseResourceIndex(Me.ResourceType, m_ResourceIndex, Owner)
+                Owner.Document.Project.ResourceManager.ReleaseResourceIndex(Me.ResourceType, m_ResourceIndex, ResourceUser)
             End If
 
             ' Cleared before acquiring, so a failed or skipped acquisition never leaves an already
@@ -394,13 +407,13 @@ Namespace Shapes
                 ' created only on a platform where the type is static. With a dynamic type or no
                 ' platform nothing is assigned.
                 If index < 0 Then
-                    resourceInfo = Owner.Document.Project.ResourceManager.CreateNextResource(Me.ResourceType, Owner, String.Empty, False, index, startIndex)
+                    resourceInfo = Owner.Document.Project.ResourceManager.CreateNextResource(Me.ResourceType, ResourceUser, String.Empty, False, index, startIndex)
                 ElseIf MustBeUnique AndAlso Owner.Document.Project.ResourceManager.IsResourceIndexUsed(Me.ResourceType, index) Then
-                    resourceInfo = Owner.Document.Project.ResourceManager.CreateNextResource(Me.ResourceType, Owner, String.Empty, False, index)
-                ElseIf Owner.Document.Project.ResourceManager.AcquireResourceIndex(Me.ResourceType, index, Owner) Then
+                    resourceInfo = Owner.Document.Project.ResourceManager.CreateNextResource(Me.ResourceType, ResourceUser, String.Empty, False, index)
+                ElseIf Owner.Document.Project.ResourceManager.AcquireResourceIndex(Me.ResourceType, index, ResourceUser) Then
                     resourceInfo = Owner.Document.Project.ResourceManager.UsedResources.GetResourceInfo(Me.ResourceType, index, False)
                 ElseIf Owner.Project.DevicePlatform IsNot Nothing AndAlso (Owner.Project.DevicePlatform.GetResourceMode(Me.ResourceType) And ResourceMode.Dynamic) = 0 Then ' Device platform is set and resource is static: create the next resource
-                    resourceInfo = Owner.Document.Project.ResourceManager.CreateNextResource(Me.ResourceType, Owner, String.Empty, False, index)
+                    resourceInfo = Owner.Document.Project.ResourceManager.CreateNextResource(Me.ResourceType, ResourceUser, String.Empty, False, index)
                 End If
 
                 If resourceInfo IsNot Nothing Then
@@ -442,7 +455,7 @@ Namespace Shapes
             End If
 
             If Owner.Project IsNot Nothing Then
-                Owner.Document.Project.ResourceManager.ReleaseResourceIndex(Me.ResourceType, m_ResourceIndex, Owner)
+                Owner.Document.Project.ResourceManager.ReleaseResourceIndex(Me.ResourceType, m_ResourceIndex, ResourceUser)
             End If
             m_ResourceIndex = -1
             MyBase.Value = -1

@@ -17,6 +17,9 @@ Namespace Shapes
 
     Private m_LinkedProperties As List(Of ShapeProperty)
 
+    ''' <summary>The property this one is linked to (AddLinkedProperty), whose value it follows.</summary>
+    Private m_LinkSource As ShapeProperty
+
     Private m_SerializedValue As String
 
     Private m_Tag As Object
@@ -104,6 +107,18 @@ Namespace Shapes
       prop.Value = Value
     End Sub
 
+    Friend ReadOnly Property LinkSource As ShapeProperty
+      Get
+        Return m_LinkSource
+      End Get
+    End Property
+
+    Friend ReadOnly Property LinkedProperties As IEnumerable(Of ShapeProperty)
+      Get
+        Return If(m_LinkedProperties, New List(Of ShapeProperty)())
+      End Get
+    End Property
+
     Friend Sub ClearLinkedProperties()
       If m_LinkedProperties IsNot Nothing Then m_LinkedProperties.Clear()
     End Sub
@@ -111,6 +126,7 @@ Namespace Shapes
     Public Sub AddLinkedProperty(ByVal prop As ShapeProperty)
       If m_LinkedProperties Is Nothing Then m_LinkedProperties = New List(Of ShapeProperty)()
       m_LinkedProperties.Add(prop)
+      prop.m_LinkSource = Me
       ' A newly linked property takes the pending serialized value if one exists. Otherwise it
       ' silently copies the current value.
       If m_SerializedValue IsNot Nothing Then

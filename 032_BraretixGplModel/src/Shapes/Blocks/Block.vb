@@ -1276,11 +1276,10 @@ Namespace Shapes.Blocks
         End Sub
 
         Friend Overridable Sub DeassignResources()
-            ' One call releases everything the project's resource manager holds for this block.
+            ' One call releases everything the project's resource manager holds for this block, also for a block
+            ' inside a toolbox block, whose resources its toolbox block acquired for it.
             If (Me.Document IsNot Nothing AndAlso Me.Document.Project IsNot Nothing AndAlso TypeOf (Me) Is ISelfResourceManageable) Then
-                If DirectCast(Me, ISelfResourceManageable).ResourceManagementEnabled Then
-                    Document.Project.ResourceManager.ReleaseAllResources(Me)
-                End If
+                Document.Project.ResourceManager.ReleaseAllResources(Me)
             End If
         End Sub
 
