@@ -161,10 +161,10 @@ Namespace Tools
                 For j As Integer = 0 To value.Height() - 1
                     Dim k As Color = value.GetPixel(i, j)
                     ' The weights sum to 1, so x stays within 0 to 255. Light pixels turn
-                    ' transparent and dark ones opaque: grey 100 gives alpha 155. Source alpha is
-                    ' ignored.
+                    ' transparent and dark ones opaque: grey 100 gives alpha 155. The source alpha
+                    ' scales it, so a transparent pixel stays transparent.
                     Dim x As Byte = CByte(k.R * 0.3 + k.G * 0.59 + k.B * 0.11)
-                    n.SetPixel(i, j, Color.FromArgb(255 - x, _
+                    n.SetPixel(i, j, Color.FromArgb((255 - x) * k.A \ 255, _
                                                     toColor))
                 Next
             Next
