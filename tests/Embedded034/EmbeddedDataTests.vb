@@ -36,4 +36,12 @@ Public Class EmbeddedDataTests
         Next
     End Sub
 
+    <Fact>
+    Public Sub TheIP2ToolboxListsOneInternalVariableTheIP2ControlVariable()
+        Dim platform As New IP2Platform(New DynamicDevice(), Nothing)
+        ' As the Toolbox pane lists the platform's default toolbox, keeping the blocks the platform supports.
+        Dim entries = platform.GetDefaultToolbox().Groups.SelectMany(Function(g) g.Elements).Where(Function(e) e.BaseInstance IsNot Nothing AndAlso platform.IsShapeSupported(CType(e.BaseInstance, Shapes.Shape)))
+        Assert.Equal(GetType(Shapes.Blocks.IP2.IP2ControlNumericVariable), Assert.Single(entries, Function(e) e.Name = "Internal Variable").Type)
+    End Sub
+
 End Class

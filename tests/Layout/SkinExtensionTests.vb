@@ -23,4 +23,23 @@ Public Class SkinExtensionTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub UnderTheSkinAConstantsBlankLogoHidesNothingOfItsValue()
+        Using main As New Forms.Main()
+            main.Show()
+            Application.DoEvents()
+            Dim app = CType(GetType(Forms.Main).GetField("m_MainUI", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(main), GplApplication)
+            app.ApplicationExtensionManager.RegisterExtensionsFromFolder(ProgramRun.Beside(""), "RALNEZO.Gpl.Skin.Actions.dll")
+            Dim skin = Assert.Single(app.ApplicationExtensionManager.RegisteredExtensions, Function(e) e.GetType().FullName = "Braretix.Gpl.Skin.SkinApplication")
+            Try
+                ' The logo made afresh, as for a constant first drawn with the skin on: its store and the block each recolour the art.
+                CType(GetType(Gpl.Model.Shapes.Shape).GetField("_ImageCache", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing), IDictionary).Remove(GetType(Gpl.Model.Shapes.Blocks.InternalConstantNumeric))
+                Dim logo = CType(New Gpl.Model.Shapes.Blocks.InternalConstantNumeric(7.75).GetImage(), Drawing.Bitmap)
+                Assert.All(Enumerable.Range(0, logo.Width * logo.Height), Sub(i) Assert.Equal(0, logo.GetPixel(i Mod logo.Width, i \ logo.Width).A))
+            Finally
+                skin.Unregister()
+            End Try
+        End Using
+    End Sub
+
 End Class

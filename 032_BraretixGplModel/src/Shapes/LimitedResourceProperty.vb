@@ -167,7 +167,7 @@ Namespace Shapes
         ''' The user the resource is held for: the block inside a toolbox block whose index is linked to this property and
         ''' whose content the resource drives (it stands for the resource, which takes its name), else the owner.
         ''' </summary>
-        Private ReadOnly Property ResourceUser As IResourceUser
+        Friend ReadOnly Property ResourceUser As IResourceUser
             Get
                 Dim inner = LinkedProperties.Select(Function(p) p.Owner).OfType(Of IResourceDrivenContent)().FirstOrDefault()
                 Return If(TryCast(inner, IResourceUser), Owner)

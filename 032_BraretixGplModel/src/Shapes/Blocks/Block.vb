@@ -1276,10 +1276,15 @@ Namespace Shapes.Blocks
         End Sub
 
         Friend Overridable Sub DeassignResources()
-            ' One call releases everything the project's resource manager holds for this block, also for a block
-            ' inside a toolbox block, whose resources its toolbox block acquired for it.
+            ' One call releases everything the project's resource manager holds for this block.
             If (Me.Document IsNot Nothing AndAlso Me.Document.Project IsNot Nothing AndAlso TypeOf (Me) Is ISelfResourceManageable) Then
-                Document.Project.ResourceManager.ReleaseAllResources(Me)
+                If DirectCast(Me, ISelfResourceManageable).ResourceManagementEnabled Then
+                    Document.Project.ResourceManager.ReleaseAllResources(Me)
+                    ' A toolbox block's resources are held for the blocks inside it: those are released too.
+                    For Each lrp In Properties.OfType(Of LimitedResourceProperty)().Where(Function(p) p.ResourceUser IsNot Me)
+                        Document.Project.ResourceManager.ReleaseAllResources(lrp.ResourceUser)
+                    Next
+                End If
             End If
         End Sub
 
