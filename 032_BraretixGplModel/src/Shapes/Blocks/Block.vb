@@ -1280,6 +1280,10 @@ Namespace Shapes.Blocks
             If (Me.Document IsNot Nothing AndAlso Me.Document.Project IsNot Nothing AndAlso TypeOf (Me) Is ISelfResourceManageable) Then
                 If DirectCast(Me, ISelfResourceManageable).ResourceManagementEnabled Then
                     Document.Project.ResourceManager.ReleaseAllResources(Me)
+                    ' A toolbox block's resources are held for the blocks inside it: those are released too.
+                    For Each lrp In Properties.OfType(Of LimitedResourceProperty)().Where(Function(p) p.ResourceUser IsNot Me)
+                        Document.Project.ResourceManager.ReleaseAllResources(lrp.ResourceUser)
+                    Next
                 End If
             End If
         End Sub
