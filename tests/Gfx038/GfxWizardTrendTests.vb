@@ -34,6 +34,32 @@ Public Class GfxWizardTrendTests
     End Sub
 
     <Fact>
+    Public Sub ChoosingUploadFromDeviceOnTheSynchronizeWizardsFirstPageListsTheUploadOptions()
+        WithController1(
+            Sub(main, app)
+                Dim options As List(Of String) = Nothing
+                Dim failure As Exception = Nothing
+                main.BeginInvoke(New MethodInvoker(
+                    Sub()
+                        Dim wizard = Application.OpenForms.OfType(Of UIPlatforms.Synchronization.Synchronization)().Single()
+                        Dim page = FindVisible(Of UIPlatforms.Synchronization.Selection)(wizard)
+                        Try
+                            CType(page.Controls.Find("rbUpload", True).Single(), System.Windows.Forms.RadioButton).PerformClick() ' "Upload from device"
+                        Catch ex As Exception
+                            failure = ex
+                        End Try
+                        options = page.Controls.Find("pnlOptions", True).Single().Controls.Cast(Of Control)().Select(Function(c) c.Text).ToList()
+                        wizard.Close()
+                    End Sub))
+                app.Synchronize(main)
+
+                Assert.Null(failure)
+                Assert.Contains("Upload PID loops parameters", options)
+                Assert.DoesNotContain("Backup code to device", options)
+            End Sub)
+    End Sub
+
+    <Fact>
     Public Sub ALiveTrendLogBlockShowsItsChart()
         WithController1(
             Sub(main, app)

@@ -57,6 +57,40 @@ Public Class ShortStackPidLoopTests
     End Sub
 
     <Fact>
+    Public Sub APidLoopsParametersWrittenToTheDeviceComeBackBySynchronizeUploadFromDevice()
+        Dim port As Integer
+        Dim standIn = StartBcpStandIn(port, "LonStandIn.xml")
+        Try
+            GfxLonBuildTests.WithGfxOn("Controller2", LonWorksAX(port),
+                Sub(app, main, dialogs)
+                    Dim pid = PlaceTwoLoops(app)(1)
+                    pid.ProportionalBand.Value = 6.5
+                    pid.IntegralTime.Value = 120
+                    pid.ReverseAction.Value = True
+                    pid.ConfigureDevice(app.DevicePlatform) ' as the monitoring window's Apply writes them
+                    pid.ProportionalBand.Value = 9
+                    pid.IntegralTime.Value = 60
+                    pid.ReverseAction.Value = False
+
+                    ' Synchronize, Upload from device, as the wizard runs it.
+                    Dim manager = New Braretix.Gpl.Model.Synchronization.DefaultSynchronizationManagerCreator().CreateSynchronizationManager(app.DevicePlatform)
+                    manager.SetResourceManager(app.ProjectManager.Project.ResourceManager)
+                    manager.Direction = Braretix.Gpl.Model.Configuration.SynchronizationDirection.UploadFromDevice
+                    manager.InitializeTasks()
+                    manager.Run()
+                    Dim failed = manager.Tasks.Where(Function(t) t.HasBeenRun AndAlso Not t.RunResult.Success).Select(Function(t) t.TaskName & ": " & t.RunResult.Exception.ToString()).ToList()
+                    Assert.True(failed.Count = 0, String.Join(Environment.NewLine, failed))
+
+                    Assert.Equal(6.5, CDbl(pid.ProportionalBand.Value))
+                    Assert.Equal(120.0, CDbl(pid.IntegralTime.Value))
+                    Assert.True(CBool(pid.ReverseAction.Value))
+                End Sub)
+        Finally
+            standIn.Kill()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub APidLoopsMonitoringWindowReopenedWithAutoRangeSavedOffShowsTheLoopsValuesInItsFirstWindow()
         GfxLonBuildTests.WithGfxOn("Controller2", Nothing,
             Sub(app, main, dialogs)

@@ -194,7 +194,7 @@ Public Class Selection
         ' The multiple-device buttons sit in their own panels, so Windows Forms does not uncheck
         ' them against the others. Unchecking the other buttons raises this handler again for each
         ' of them, so LoadParameters may run several times for one click.
-        EnsureSynchronizeModeIsUnique(CType(sender, RadioButton))
+        EnsureSynchronizeModeIsUnique(CType(sender, System.Windows.Forms.RadioButton))
 
         With m_Wizard.GetData(Of WizardData)
             If rbDownload.Checked OrElse rbDownloadMultiple.Checked Then
@@ -232,7 +232,7 @@ Public Class Selection
     ''' <summary>
     ''' When a radio button in a group panel is checked, we want to uncheck all the other options.
     ''' </summary>
-    Private Sub EnsureSynchronizeModeIsUnique(rbSender As RadioButton)
+    Private Sub EnsureSynchronizeModeIsUnique(rbSender As System.Windows.Forms.RadioButton)
         ' An unchecked sender needs nothing done. This also stops the nested events from
         ' unchecking buttons again.
         If Not rbSender.Checked Then Return
