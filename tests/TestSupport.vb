@@ -75,3 +75,23 @@ Public Module LocalServers
         Return standIn
     End Function
 End Module
+
+''' <summary>The Scheduler (011) as its program starts it, on the BCP stand-in (stubs/BcpServer).</summary>
+Public Module SchedulerWindow
+    ''' <summary>Runs the test with the stand-in's port and the shown main window; the application is closed and the stand-in stopped after.</summary>
+    Public Sub RunSchedulerOnBcpStandIn(test As Action(Of Integer, Braretix.Scheduler.Main), Optional stationFile As String = Nothing)
+        Dim port As Integer
+        Dim standIn = StartBcpStandIn(port, stationFile)
+        Braretix.Scheduler.SchedulerApplicationRuntimeManager.InitializeDll(New String() {}, True)
+        Try
+            Using form As New Braretix.Scheduler.Main()
+                form.Show()
+                Windows.Forms.Application.DoEvents()
+                test(port, form)
+            End Using
+        Finally
+            Braretix.Scheduler.SchedulerApplication.Instance?.Dispose()
+            standIn.Kill()
+        End Try
+    End Sub
+End Module

@@ -44,18 +44,23 @@ Public Class ObjectTreeWindowTests
         For i = 1 To 30
             manager.DisplayableObjects.Add(New Group())
         Next
+        Dim rows = RowsAtFirstShow(manager, 20)
+        ' The group opened at the first show holds one row more than the others.
+        Assert.Equal(2 * (rows(1) - rows(0)), rows(21) - rows(20))
+    End Sub
+
+    ''' <summary>The tops of the tree's rows at its first show, a child of the group at the index given selected.</summary>
+    Private Shared Function RowsAtFirstShow(manager As Manager, opened As Integer) As List(Of Integer)
         Dim selected As New Group()
-        manager.DisplayableObjects(20).DisplayableObjects.Add(selected)
+        manager.DisplayableObjects(opened).DisplayableObjects.Add(selected)
         manager.SelectedObjects.Add(selected)
         Using tree As New ObjectTreeDisplayer() With {.Size = New System.Drawing.Size(500, 300)}
             tree.TreeManager = manager
             tree.Show()
             Application.DoEvents()
-            Dim rows = CType(tree.Controls.Find("utvObjects", True).Single(), Infragistics.Win.UltraWinTree.UltraTree).Nodes.Select(Function(n) n.Bounds.Y).ToList()
-            ' The group opened at the first show holds one row more than the others.
-            Assert.Equal(2 * (rows(1) - rows(0)), rows(21) - rows(20))
+            Return CType(tree.Controls.Find("utvObjects", True).Single(), Infragistics.Win.UltraWinTree.UltraTree).Nodes.Select(Function(n) n.Bounds.Y).ToList()
         End Using
-    End Sub
+    End Function
 
     ''' <summary>A group whose children the tree orders by name.</summary>
     Private Class SortedGroup
@@ -82,18 +87,10 @@ Public Class ObjectTreeWindowTests
         For Each name In {"B", "A"}
             manager.DisplayableObjects(2).DisplayableObjects.Add(New Named() With {.Name = name})
         Next
-        Dim selected As New Group()
-        manager.DisplayableObjects(0).DisplayableObjects.Add(selected)
-        manager.SelectedObjects.Add(selected)
-        Using tree As New ObjectTreeDisplayer() With {.Size = New System.Drawing.Size(500, 300)}
-            tree.TreeManager = manager
-            tree.Show()
-            Application.DoEvents()
-            Dim rows = CType(tree.Controls.Find("utvObjects", True).Single(), Infragistics.Win.UltraWinTree.UltraTree).Nodes.Select(Function(n) n.Bounds.Y).ToList()
-            ' The first group is open on its one child; the sorted group stays closed.
-            Dim row = rows(2) - rows(1)
-            Assert.Equal({0, 2, 3, 4, 5, 6}.Select(Function(r) rows(0) + r * row), rows)
-        End Using
+        Dim rows = RowsAtFirstShow(manager, 0)
+        ' The first group is open on its one child; the sorted group stays closed.
+        Dim row = rows(2) - rows(1)
+        Assert.Equal({0, 2, 3, 4, 5, 6}.Select(Function(r) rows(0) + r * row), rows)
     End Sub
 
 End Class

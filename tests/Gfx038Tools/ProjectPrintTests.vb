@@ -7,13 +7,19 @@ Imports Braretix.Gpl.UI
 ''' <summary>GFX's (038) Print Project to the machine's printer (the README's CUPS PDF printer, which writes the printing user's ~/PDF).</summary>
 Public Class ProjectPrintTests
 
+    ''' <summary>The window shown with a new project, as GFX starts.</summary>
+    Private Shared Function StartWithNewProject(main As Forms.Main) As GplApplication
+        main.Show()
+        Application.DoEvents()
+        Dim app = CType(GetType(Forms.Main).GetField("m_MainUI", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(main), GplApplication)
+        app.CreateNewProject(False)
+        Return app
+    End Function
+
     <Fact>
     Public Sub PrintProjectPrintsOnThePageSetupsPaperAndOrientation()
         Using main As New Forms.Main()
-            main.Show()
-            Application.DoEvents()
-            Dim app = CType(GetType(Forms.Main).GetField("m_MainUI", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(main), GplApplication)
-            app.CreateNewProject(False)
+            Dim app = StartWithNewProject(main)
             ' A5 landscape chosen in Page Setup, which the Print Project dialog hands to its printer.
             Dim setup = app.DefaultPrintDocument.DefaultPageSettings
             setup.PaperSize = app.DefaultPrintDocument.PrinterSettings.PaperSizes.Cast(Of PaperSize)().First(Function(p) p.PaperName = "A5")
@@ -45,10 +51,7 @@ Public Class ProjectPrintTests
     <Fact>
     Public Sub PrintProjectPrintsATextDocumentAfterASheetAsItPrintsAlone()
         Using main As New Forms.Main(), folder As New TempFolder()
-            main.Show()
-            Application.DoEvents()
-            Dim app = CType(GetType(Forms.Main).GetField("m_MainUI", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(main), GplApplication)
-            app.CreateNewProject(False)
+            Dim app = StartWithNewProject(main)
             Dim text As New TextDocument("Notes")
             Using box As New RichTextBox() With {.Text = "Plant notes" & vbLf & "Last line."}
                 text.Text = box.Rtf ' as the text document's view keeps it

@@ -6,14 +6,19 @@ Imports Braretix.Shared.Runtime
 ''' <summary>The skin plug-in (025) loaded by the GFX main window (038) as an application extension restyles the window.</summary>
 Public Class SkinExtensionTests
 
+    ''' <summary>The window shown, then the skin plug-in beside the tests registered as GFX loads its Extensions folder.</summary>
+    Private Shared Function RegisterSkin(main As Forms.Main) As IApplicationExtension
+        main.Show()
+        Application.DoEvents()
+        Dim app = CType(GetType(Forms.Main).GetField("m_MainUI", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(main), GplApplication)
+        app.ApplicationExtensionManager.RegisterExtensionsFromFolder(ProgramRun.Beside(""), "RALNEZO.Gpl.Skin.Actions.dll")
+        Return Assert.Single(app.ApplicationExtensionManager.RegisteredExtensions, Function(e) e.GetType().FullName = "Braretix.Gpl.Skin.SkinApplication")
+    End Function
+
     <Fact>
     Public Sub TheSkinExtensionLoadsAndRunsItsWholePass()
         Using main As New Forms.Main()
-            main.Show()
-            Application.DoEvents()
-            Dim app = CType(GetType(Forms.Main).GetField("m_MainUI", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(main), GplApplication)
-            app.ApplicationExtensionManager.RegisterExtensionsFromFolder(ProgramRun.Beside(""), "RALNEZO.Gpl.Skin.Actions.dll")
-            Dim skin = Assert.Single(app.ApplicationExtensionManager.RegisteredExtensions, Function(e) e.GetType().FullName = "Braretix.Gpl.Skin.SkinApplication")
+            Dim skin = RegisterSkin(main)
             Try
                 Assert.Equal(Drawing.Color.White, CustomizablePropertyManager.GetPropertyValue(GetType(Forms.TrendLogBaseForm), "HeadForeColor"))
             Finally
@@ -26,11 +31,7 @@ Public Class SkinExtensionTests
     <Fact>
     Public Sub UnderTheSkinAConstantsBlankLogoHidesNothingOfItsValue()
         Using main As New Forms.Main()
-            main.Show()
-            Application.DoEvents()
-            Dim app = CType(GetType(Forms.Main).GetField("m_MainUI", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(main), GplApplication)
-            app.ApplicationExtensionManager.RegisterExtensionsFromFolder(ProgramRun.Beside(""), "RALNEZO.Gpl.Skin.Actions.dll")
-            Dim skin = Assert.Single(app.ApplicationExtensionManager.RegisteredExtensions, Function(e) e.GetType().FullName = "Braretix.Gpl.Skin.SkinApplication")
+            Dim skin = RegisterSkin(main)
             Try
                 ' The logo made afresh, as for a constant first drawn with the skin on: its store and the block each recolour the art.
                 CType(GetType(Gpl.Model.Shapes.Shape).GetField("_ImageCache", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing), IDictionary).Remove(GetType(Gpl.Model.Shapes.Blocks.InternalConstantNumeric))

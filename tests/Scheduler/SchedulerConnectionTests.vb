@@ -86,13 +86,8 @@ Public Class SchedulerConnectionTests
     Public Sub FileRemoveIsOfferedForTheDeviceConnectedToAndNotForTheOneBefore()
         ' BACnet AX, then LNS (a LON device, whose schedules are not removable), then BACnet AX again, as File > Connect To Server
         ' changes the device while the Weekly Schedule view stays.
-        Dim port As Integer
-        Dim standIn = StartBcpStandIn(port)
-        Braretix.Scheduler.SchedulerApplicationRuntimeManager.InitializeDll(New String() {}, True)
-        Try
-            Using form As New Braretix.Scheduler.Main()
-                form.Show()
-                System.Windows.Forms.Application.DoEvents()
+        RunSchedulerOnBcpStandIn(
+            Sub(port, form)
                 Dim app = Braretix.Scheduler.SchedulerApplication.Instance
                 Dim bacnet = ObjectServerCreator.CreateAndOpenBacnetObjectServer(New Dictionary(Of String, String) From {
                     {"serverendpoint", "localhost:" & port}, {"autoloadnetworktree", "True"}, {"username", "admin"}, {"password", "admin"}, {"directconnection", "True"}})
@@ -106,11 +101,7 @@ Public Class SchedulerConnectionTests
                 Assert.True(remove.Visible)
                 lns.Server.CloseConnection()
                 bacnet.Server.CloseConnection()
-            End Using
-        Finally
-            Braretix.Scheduler.SchedulerApplication.Instance?.Dispose()
-            standIn.Kill()
-        End Try
+            End Sub)
     End Sub
 
 End Class

@@ -12,23 +12,18 @@ Public Class LonAXSendToDeviceTests
 
     <Fact>
     Public Sub WeeklyScheduleSentToControllerTwoIsReadBack()
-        Dim port As Integer
-        Dim standIn = StartBcpStandIn(port, "LonStandIn.xml")
-        Braretix.Scheduler.SchedulerApplicationRuntimeManager.InitializeDll(New String() {}, True)
-        Try
-            Dim connect = Function()
-                              Dim context = ObjectServerCreator.CreateAndOpenLonAXObjectServer(New Dictionary(Of String, String) From {
-                                  {"serverendpoint", "127.0.0.1:" & port}, {"username", "admin"}, {"password", "admin"}, {"autoloadnetworktree", "true"}})
-                              Dim device = CType(context.Server, Braretix.Network.Data.Lon.AX.AXObjectServer).Networks("LON").Devices("Controller2")
-                              Assert.True(Braretix.Scheduler.SchedulerApplication.Instance.IsDeviceSupported(device), "a device the Scheduler takes")
-                              Braretix.Scheduler.SchedulerApplication.Instance.ConnectToDevice(device, False, False, False)
-                              Application.DoEvents()
-                              Assert.True(Braretix.Scheduler.SchedulerApplication.Instance.PlatForm.DeviceIsOnline(True), "online")
-                              Return context
-                          End Function
-            Using form As New Braretix.Scheduler.Main()
-                form.Show()
-                Application.DoEvents()
+        RunSchedulerOnBcpStandIn(
+            Sub(port, form)
+                Dim connect = Function()
+                                  Dim opened = ObjectServerCreator.CreateAndOpenLonAXObjectServer(New Dictionary(Of String, String) From {
+                                      {"serverendpoint", "127.0.0.1:" & port}, {"username", "admin"}, {"password", "admin"}, {"autoloadnetworktree", "true"}})
+                                  Dim device = CType(opened.Server, Braretix.Network.Data.Lon.AX.AXObjectServer).Networks("LON").Devices("Controller2")
+                                  Assert.True(Braretix.Scheduler.SchedulerApplication.Instance.IsDeviceSupported(device), "a device the Scheduler takes")
+                                  Braretix.Scheduler.SchedulerApplication.Instance.ConnectToDevice(device, False, False, False)
+                                  Application.DoEvents()
+                                  Assert.True(Braretix.Scheduler.SchedulerApplication.Instance.PlatForm.DeviceIsOnline(True), "online")
+                                  Return opened
+                              End Function
                 Dim context = connect()
                 Dim platform = Braretix.Scheduler.SchedulerApplication.Instance.PlatForm
                 Dim schedule = CType(platform.DataManager.Schedules(0), LonSchedule)
@@ -44,22 +39,13 @@ Public Class LonAXSendToDeviceTests
                 Dim monday = platform.DataManager.Schedules(0).WeekSchedule.DaySchedules(DayOfWeek.Monday).DaySchedule
                 Assert.Equal({"08:00 Unoccupied", "17:30 Occupied"}, monday.Cast(Of Braretix.Scheduler.Model.Data.TimeValue)().Where(Function(t) Not t.EndOfPeriod).Select(Function(t) String.Format("{0:00}:{1:00} {2}", t.Time.Hour, t.Time.Minute, t.Value)))
                 context.Server.CloseConnection()
-            End Using
-        Finally
-            Braretix.Scheduler.SchedulerApplication.Instance?.Dispose()
-            standIn.Kill()
-        End Try
+            End Sub, "LonStandIn.xml")
     End Sub
 
     <Fact>
     Public Sub ImportFromDeviceOfControllerTwoWithNoScheduleYetShowsAnEmptySchedule()
-        Dim port As Integer
-        Dim standIn = StartBcpStandIn(port, "LonStandIn.xml")
-        Braretix.Scheduler.SchedulerApplicationRuntimeManager.InitializeDll(New String() {}, True)
-        Try
-            Using form As New Braretix.Scheduler.Main()
-                form.Show()
-                Application.DoEvents()
+        RunSchedulerOnBcpStandIn(
+            Sub(port, form)
                 Dim context = ObjectServerCreator.CreateAndOpenLonAXObjectServer(New Dictionary(Of String, String) From {
                     {"serverendpoint", "127.0.0.1:" & port}, {"username", "admin"}, {"password", "admin"}, {"autoloadnetworktree", "true"}})
                 Dim app = Braretix.Scheduler.SchedulerApplication.Instance
@@ -76,11 +62,7 @@ Public Class LonAXSendToDeviceTests
                 Assert.True(app.PlatForm.DataManager.Schedules(0).IsEmpty())
                 Assert.Equal(Braretix.Scheduler.UI.Enums.StaticMonthMenu.Any, app.ScheduleManager.ScheduleEffectiveDateRangeManager.CalendarEntryManager.DateTimeDateRangeStart.Month())
                 context.Server.CloseConnection()
-            End Using
-        Finally
-            Braretix.Scheduler.SchedulerApplication.Instance?.Dispose()
-            standIn.Kill()
-        End Try
+            End Sub, "LonStandIn.xml")
     End Sub
 
 End Class
