@@ -8,7 +8,8 @@
 ' the LON field bus services GetDeviceState (the device's state), GetDeviceTemplate (its DeviceTemplate element), ReadFtp
 ' (its DeviceFile elements by file index) and WriteFtp (kept in those elements while the stand-in runs), configuration
 ' property reads and writes (its CpValues element, by offset), network variable management data (its template's NV
-' attributes), network variable reads and writes (an NV's value) and explicit messages (its Message elements' responses).
+' attributes), network variable reads and writes (an NV's value; a request written to nviRequest moves the state of a ShortStack
+' program loader's nvoProgramStatus) and explicit messages (its Message elements' responses).
 ' A field bus request before login, or a write from a user who may not write, gets the device's BACnet error. Other
 ' field bus services are answered ServiceNotImplemented.
 Imports System.Net
@@ -320,6 +321,14 @@ Public Class BcpStandInServer
         If nvs Is Nothing Then Return LonFailed(service)
         For i As Integer = 0 To nvs.Count - 1
             nvs(i).SetAttributeValue("value", BitConverter.ToString(request.Value(i)).Replace("-", ""))
+            ' A request written to the node object's nviRequest (object index, request): the LonMark object of that index (its
+            ' place in the template) with an nvoProgramStatus (a ShortStack program loader) takes at once the state the request
+            ' leads to: disable halted, enable, restart and commit download running, prepare download idle.
+            Dim value As Byte() = request.Value(i)
+            If CStr(nvs(i).Attribute("name")) <> "nviRequest" OrElse value.Length < 3 Then Continue For
+            Dim state As String = If(value(2) = 1, "04", If(value(2) = 7 OrElse value(2) = 18 OrElse value(2) = 21, "03", If(value(2) = 20, "01", Nothing)))
+            Dim status As XElement = FindLonDevice(request.DeviceHandle).Descendants("LMO").ElementAtOrDefault(value(0) * 256 + value(1))?.Descendants("NV").FirstOrDefault(Function(nv) CStr(nv.Attribute("name")) = "nvoProgramStatus")
+            If state IsNot Nothing Then status?.SetAttributeValue("value", state)
         Next
         Return LonAnswer(PduType.Response, service, New Lon.WriteNetworkVariableSuccessResponse With {
             .NetworkInterfaceName = request.NetworkInterfaceName, .DeviceHandle = request.DeviceHandle, .DeviceSubnetId = request.DeviceSubnetId, .DeviceNodeId = request.DeviceNodeId,

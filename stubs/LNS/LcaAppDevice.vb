@@ -1,6 +1,6 @@
 ' Stand-in for the Echelon LNS object server COM library (Echelon.LNS.Interop), which can't be had here:
 ' in-memory application devices with their interface (LonMark objects, network variables, configuration
-' properties, message tags) and files.
+' properties, message tags) and files; a ShortStack program loader's state follows the requests written to nviRequest.
 Imports System.Runtime.InteropServices
 
 Namespace Echelon.LNS.Interop
@@ -54,6 +54,26 @@ Namespace Echelon.LNS.Interop
         Public Sub Upgrade(template As Object, options As Object)
             DeviceTemplate = CType(template, LcaDeviceTemplate)
             [Interface].CopyFrom(DeviceTemplate.Interface)
+        End Sub
+
+        ''' <summary>
+        ''' A request written to the node object's nviRequest (object index, request): the LonMark object of that index with an
+        ''' nvoProgramStatus (a ShortStack program loader) takes at once the state the request leads to: disable halted (4),
+        ''' enable, restart and commit download running (3), prepare download idle (1).
+        ''' </summary>
+        Friend Sub CarryOutRequest(objectIndex As Integer, request As Integer)
+            Dim state As Byte
+            Select Case request
+                Case 1 : state = 4
+                Case 7, 18, 21 : state = 3
+                Case 20 : state = 1
+                Case Else : Return
+            End Select
+            For Each lmo As LcaLonMarkObject In [Interface].LonMarkObjects
+                For Each nv As LcaNetworkVariable In lmo.NetworkVariables
+                    If lmo.Index = objectIndex AndAlso nv.ProgrammaticName = "nvoProgramStatus" Then nv.SetValue(New Byte() {state})
+                Next
+            Next
         End Sub
 
         ''' <summary>The device's explicit message point.</summary>
@@ -240,6 +260,7 @@ Namespace Echelon.LNS.Interop
             Dim changed As Boolean = Not bytes.SequenceEqual(Value)
             Value = bytes
             If changed Then LcaMonitorSet.NotifyNvChanged(Me)
+            If ProgrammaticName = "nviRequest" AndAlso bytes.Length >= 3 Then AppDevice?.CarryOutRequest(bytes(0) * 256 + bytes(1), bytes(2))
         End Sub
 
         Friend Function Clone() As LcaNetworkVariable

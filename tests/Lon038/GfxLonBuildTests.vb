@@ -24,6 +24,49 @@ Public Class GfxLonBuildTests
                 GetType(Braretix.Gpl.Model.Shapes.Blocks.ShortStack.ShortStackNetworkVariableInput), GetType(Braretix.Gpl.Model.Shapes.Blocks.ShortStack.ShortStackNetworkVariableOutput))
     End Sub
 
+    ''' <summary>
+    ''' Build And Send to the ShortStack controller over LonWorks AX: the program's code lands in the device's code file, the
+    ''' device's program loader taking the download's requests; a second send after a change sends the changed code.
+    ''' </summary>
+    <Fact>
+    Public Sub AShortStackProgramIsSentAndSentAgainAfterAChange()
+        Dim port As Integer
+        Dim standIn = StartBcpStandIn(port, "LonStandIn.xml")
+        Try
+            WithGfxOn("Controller2", ShortStackPidLoopTests.LonWorksAX(port),
+                Sub(app, main, dialogs)
+                    Dim sheet = app.ProjectManager.Project.Documents.OfType(Of Braretix.Gpl.Model.DrawingDocument)().First()
+                    Dim blocks = {GetType(Braretix.Gpl.Model.Shapes.Blocks.ShortStack.ShortStackNetworkVariableInput), GetType(Braretix.Gpl.Model.Shapes.Blocks.ShortStack.ShortStackNetworkVariableInput),
+                                  GetType(Braretix.Gpl.Model.Shapes.Blocks.Add), GetType(Braretix.Gpl.Model.Shapes.Blocks.ShortStack.ShortStackNetworkVariableOutput),
+                                  GetType(Braretix.Gpl.Model.Shapes.Blocks.ShortStack.ShortStackNetworkVariableOutput)}.Select(Function(t) CType(Activator.CreateInstance(t), Braretix.Gpl.Model.Shapes.Blocks.Block)).ToList()
+                    For Each block In blocks.Take(4)
+                        sheet.Shapes.Add(block)
+                    Next
+                    Braretix.Gpl.Model.Shapes.Blocks.Block.CreateLink(blocks(0).OutputPorts(0), blocks(2).InputPorts("Input1"))
+                    Braretix.Gpl.Model.Shapes.Blocks.Block.CreateLink(blocks(1).OutputPorts(0), blocks(2).InputPorts("Input2"))
+                    Braretix.Gpl.Model.Shapes.Blocks.Block.CreateLink(blocks(2).OutputPorts(0), blocks(3).InputPorts(0))
+                    Dim firstCode As Byte() = SendAndReadBack(app)
+                    ' The change: a second network variable output of the sum.
+                    sheet.Shapes.Add(blocks(4))
+                    Braretix.Gpl.Model.Shapes.Blocks.Block.CreateLink(blocks(2).OutputPorts(0), blocks(4).InputPorts(0))
+                    Assert.NotEqual(firstCode, SendAndReadBack(app))
+                    Assert.Empty(dialogs)
+                End Sub)
+        Finally
+            standIn.Kill()
+        End Try
+    End Sub
+
+    ''' <summary>Build And Send, then the code the build made, as the device's code file (the template's CompiledCode entry) holds it.</summary>
+    Private Shared Function SendAndReadBack(app As GplApplication) As Byte()
+        Assert.True(app.CompileProject(True, False, True))
+        Dim code As Byte() = CType(app.DevicePlatform.Compiler.Output, Braretix.Gpl.Model.Compilation.StackBased.StackBasedOutput).ByteCode
+        Dim file As New Braretix.Network.Data.Lon.FileTransfer With {.FileIndex = 1, .StartPosition = 0, .ReadBufferLength = code.Length}
+        app.DevicePlatform.Device.GetService(Of Braretix.Network.Data.Lon.ILonService)().ReadFtpFile(file)
+        Assert.Equal(code, file.Data.Take(code.Length))
+        Return code
+    End Function
+
     ''' <summary>A program of two network variable inputs added into a network variable output, built with its statistics.</summary>
     Private Shared Sub BuildOn(deviceName As String, platformType As Type, inputType As Type, outputType As Type)
         WithGfxOn(deviceName, Nothing,

@@ -134,7 +134,7 @@ Public Class ShortStackPidLoopTests
         End While
     End Sub
 
-    Private Shared Function LonWorksAX(port As Integer) As Func(Of IDirectConnectionHandler)
+    Friend Shared Function LonWorksAX(port As Integer) As Func(Of IDirectConnectionHandler)
         Return Function()
                    Dim handler As New LonAXConnectionHandler()
                    CType(handler, IDirectConnectionHandler).Initialize()

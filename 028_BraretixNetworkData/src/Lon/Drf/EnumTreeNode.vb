@@ -102,7 +102,7 @@ Public Class EnumTreeNode
       PerformInitialRefreshValue()
       ' Raw integer from NodeInfo.Size bytes at ByteOffset, then scaled with rounding. See
       ' ApplyScaleToValue for a worked example.
-      Dim valueIndex As Double = BinaryConverter.ToInt64(RawValueHolder.GetBytes(Me.ByteOffset, NodeInfo.Size))
+      Dim valueIndex As Double = BinaryConverter.ToInt64(RawValueHolder.GetBytes(Me.ByteOffset, NodeInfo.Size), 0, NodeInfo.Size, Endianness.BigEndian)
       valueIndex = ApplyScaleToValue(valueIndex, True)
       Return valueIndex
     End Get
