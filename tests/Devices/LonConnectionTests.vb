@@ -29,14 +29,7 @@ Public Class LonConnectionTests
         Dim standIn = StartBcpStandIn(port, "LonStandIn.xml")
         Try
             Dim devices = ConnectAndList(
-                Function()
-                    Dim handler As New LonAXConnectionHandler()
-                    CType(handler, IDirectConnectionHandler).Initialize()
-                    For Each entry In {({"txtAddress", "127.0.0.1"}), ({"txtPort", port.ToString()}), ({"txtUsername", "admin"}), ({"txtPassword", "admin"})}
-                        handler.Controls.Find(entry(0), True).Single().Text = entry(1)
-                    Next
-                    Return handler
-                End Function)
+                ShortStackPidLoopTests.LonWorksAX(port))
             Assert.Equal({"Controller1", "Controller2"}, devices.OrderBy(Function(n) n))
         Finally
             standIn.Kill()

@@ -30,31 +30,25 @@ Public Class GfxLonBuildTests
     ''' </summary>
     <Fact>
     Public Sub AShortStackProgramIsSentAndSentAgainAfterAChange()
-        Dim port As Integer
-        Dim standIn = StartBcpStandIn(port, "LonStandIn.xml")
-        Try
-            WithGfxOn("Controller2", ShortStackPidLoopTests.LonWorksAX(port),
-                Sub(app, main, dialogs)
-                    Dim sheet = app.ProjectManager.Project.Documents.OfType(Of Braretix.Gpl.Model.DrawingDocument)().First()
-                    Dim blocks = {GetType(Braretix.Gpl.Model.Shapes.Blocks.ShortStack.ShortStackNetworkVariableInput), GetType(Braretix.Gpl.Model.Shapes.Blocks.ShortStack.ShortStackNetworkVariableInput),
-                                  GetType(Braretix.Gpl.Model.Shapes.Blocks.Add), GetType(Braretix.Gpl.Model.Shapes.Blocks.ShortStack.ShortStackNetworkVariableOutput),
-                                  GetType(Braretix.Gpl.Model.Shapes.Blocks.ShortStack.ShortStackNetworkVariableOutput)}.Select(Function(t) CType(Activator.CreateInstance(t), Braretix.Gpl.Model.Shapes.Blocks.Block)).ToList()
-                    For Each block In blocks.Take(4)
-                        sheet.Shapes.Add(block)
-                    Next
-                    Braretix.Gpl.Model.Shapes.Blocks.Block.CreateLink(blocks(0).OutputPorts(0), blocks(2).InputPorts("Input1"))
-                    Braretix.Gpl.Model.Shapes.Blocks.Block.CreateLink(blocks(1).OutputPorts(0), blocks(2).InputPorts("Input2"))
-                    Braretix.Gpl.Model.Shapes.Blocks.Block.CreateLink(blocks(2).OutputPorts(0), blocks(3).InputPorts(0))
-                    Dim firstCode As Byte() = SendAndReadBack(app)
-                    ' The change: a second network variable output of the sum.
-                    sheet.Shapes.Add(blocks(4))
-                    Braretix.Gpl.Model.Shapes.Blocks.Block.CreateLink(blocks(2).OutputPorts(0), blocks(4).InputPorts(0))
-                    Assert.NotEqual(firstCode, SendAndReadBack(app))
-                    Assert.Empty(dialogs)
-                End Sub)
-        Finally
-            standIn.Kill()
-        End Try
+        WithGfxOnLonWorksAX(
+            Sub(app, main, dialogs)
+                Dim sheet = app.ProjectManager.Project.Documents.OfType(Of Braretix.Gpl.Model.DrawingDocument)().First()
+                Dim blocks = {GetType(Braretix.Gpl.Model.Shapes.Blocks.ShortStack.ShortStackNetworkVariableInput), GetType(Braretix.Gpl.Model.Shapes.Blocks.ShortStack.ShortStackNetworkVariableInput),
+                              GetType(Braretix.Gpl.Model.Shapes.Blocks.Add), GetType(Braretix.Gpl.Model.Shapes.Blocks.ShortStack.ShortStackNetworkVariableOutput),
+                              GetType(Braretix.Gpl.Model.Shapes.Blocks.ShortStack.ShortStackNetworkVariableOutput)}.Select(Function(t) CType(Activator.CreateInstance(t), Braretix.Gpl.Model.Shapes.Blocks.Block)).ToList()
+                For Each block In blocks.Take(4)
+                    sheet.Shapes.Add(block)
+                Next
+                Braretix.Gpl.Model.Shapes.Blocks.Block.CreateLink(blocks(0).OutputPorts(0), blocks(2).InputPorts("Input1"))
+                Braretix.Gpl.Model.Shapes.Blocks.Block.CreateLink(blocks(1).OutputPorts(0), blocks(2).InputPorts("Input2"))
+                Braretix.Gpl.Model.Shapes.Blocks.Block.CreateLink(blocks(2).OutputPorts(0), blocks(3).InputPorts(0))
+                Dim firstCode As Byte() = SendAndReadBack(app)
+                ' The change: a second network variable output of the sum.
+                sheet.Shapes.Add(blocks(4))
+                Braretix.Gpl.Model.Shapes.Blocks.Block.CreateLink(blocks(2).OutputPorts(0), blocks(4).InputPorts(0))
+                Assert.NotEqual(firstCode, SendAndReadBack(app))
+                Assert.Empty(dialogs)
+            End Sub)
     End Sub
 
     ''' <summary>Build And Send, then the code the build made, as the device's code file (the template's CompiledCode entry) holds it.</summary>
@@ -90,6 +84,17 @@ Public Class GfxLonBuildTests
                 Dim statistics = CType(main.Controls.Find("lvwStatistics", True).Single(), ListView).Items.Cast(Of ListViewItem)().Select(Function(i) i.Text).ToList()
                 Assert.Contains(statistics, Function(line) line.StartsWith("Code space usage:"))
             End Sub)
+    End Sub
+
+    ''' <summary>WithGfxOn the BCP stand-in's LON station (LonStandIn.xml): Controller2 reached over LonWorks AX.</summary>
+    Friend Shared Sub WithGfxOnLonWorksAX(action As Action(Of GplApplication, Forms.Main, List(Of String)))
+        Dim port As Integer
+        Dim standIn = StartBcpStandIn(port, "LonStandIn.xml")
+        Try
+            WithGfxOn("Controller2", ShortStackPidLoopTests.LonWorksAX(port), action)
+        Finally
+            standIn.Kill()
+        End Try
     End Sub
 
     ''' <summary>

@@ -16,78 +16,66 @@ Public Class ShortStackPidLoopTests
 
     <Fact>
     Public Sub TwoPidLoopsLandAndBuildAndTheirParametersAreWrittenToTheDeviceAndReadBack()
-        Dim port As Integer
-        Dim standIn = StartBcpStandIn(port, "LonStandIn.xml")
-        Try
-            GfxLonBuildTests.WithGfxOn("Controller2", LonWorksAX(port),
-                Sub(app, main, dialogs)
-                    Dim loops = PlaceTwoLoops(app)
-                    Dim built = app.CompileProject(False, False, True)
-                    Application.DoEvents()
-                    Assert.True(built, If(built, "", String.Join(Environment.NewLine, app.DevicePlatform.Compiler.Output.Errors.Select(Function(e) e.Message))))
+        GfxLonBuildTests.WithGfxOnLonWorksAX(
+            Sub(app, main, dialogs)
+                Dim loops = PlaceTwoLoops(app)
+                Dim built = app.CompileProject(False, False, True)
+                Application.DoEvents()
+                Assert.True(built, If(built, "", String.Join(Environment.NewLine, app.DevicePlatform.Compiler.Output.Errors.Select(Function(e) e.Message))))
 
-                    Dim viewer = PidValues(app)
-                    Dim row = SelectRow(viewer, loops(1))
-                    Dim window = OpenMonitor(viewer)
-                    Try
-                        ' The window's Pid Loop Configuration, bound to the loop, then its Apply.
-                        loops(1).ProportionalBand.Value = 6.5
-                        loops(1).IntegralTime.Value = 120
-                        loops(1).ReverseAction.Value = True
-                        CType(window.Controls.Find("Button1", True).Single(), Button).PerformClick()
-                        WaitForTasks(app)
-                    Finally
-                        window.Close()
-                    End Try
-                    Assert.Empty(dialogs)
+                Dim viewer = PidValues(app)
+                Dim row = SelectRow(viewer, loops(1))
+                Dim window = OpenMonitor(viewer)
+                Try
+                    ' The window's Pid Loop Configuration, bound to the loop, then its Apply.
+                    loops(1).ProportionalBand.Value = 6.5
+                    loops(1).IntegralTime.Value = 120
+                    loops(1).ReverseAction.Value = True
+                    CType(window.Controls.Find("Button1", True).Single(), Button).PerformClick()
+                    WaitForTasks(app)
+                Finally
+                    window.Close()
+                End Try
+                Assert.Empty(dialogs)
 
-                    ' Read back from the device over what the project holds.
-                    loops(1).ProportionalBand.Value = 1
-                    loops(1).IntegralTime.Value = 1
-                    loops(1).ReverseAction.Value = False
-                    loops(1).ReadConfigurationFromDevice(app.DevicePlatform)
-                    Assert.Equal(6.5, CDbl(loops(1).ProportionalBand.Value))
-                    Assert.Equal(120.0, CDbl(loops(1).IntegralTime.Value))
-                    Assert.True(CBool(loops(1).ReverseAction.Value))
-                    Assert.Equal("6.5", row.Cells.Cast(Of DataGridViewCell)().Single(Function(c) c.OwningColumn.HeaderText = "Proportional Band").FormattedValue)
-                End Sub)
-        Finally
-            standIn.Kill()
-        End Try
+                ' Read back from the device over what the project holds.
+                loops(1).ProportionalBand.Value = 1
+                loops(1).IntegralTime.Value = 1
+                loops(1).ReverseAction.Value = False
+                loops(1).ReadConfigurationFromDevice(app.DevicePlatform)
+                Assert.Equal(6.5, CDbl(loops(1).ProportionalBand.Value))
+                Assert.Equal(120.0, CDbl(loops(1).IntegralTime.Value))
+                Assert.True(CBool(loops(1).ReverseAction.Value))
+                Assert.Equal("6.5", row.Cells.Cast(Of DataGridViewCell)().Single(Function(c) c.OwningColumn.HeaderText = "Proportional Band").FormattedValue)
+            End Sub)
     End Sub
 
     <Fact>
     Public Sub APidLoopsParametersWrittenToTheDeviceComeBackBySynchronizeUploadFromDevice()
-        Dim port As Integer
-        Dim standIn = StartBcpStandIn(port, "LonStandIn.xml")
-        Try
-            GfxLonBuildTests.WithGfxOn("Controller2", LonWorksAX(port),
-                Sub(app, main, dialogs)
-                    Dim pid = PlaceTwoLoops(app)(1)
-                    pid.ProportionalBand.Value = 6.5
-                    pid.IntegralTime.Value = 120
-                    pid.ReverseAction.Value = True
-                    pid.ConfigureDevice(app.DevicePlatform) ' as the monitoring window's Apply writes them
-                    pid.ProportionalBand.Value = 9
-                    pid.IntegralTime.Value = 60
-                    pid.ReverseAction.Value = False
+        GfxLonBuildTests.WithGfxOnLonWorksAX(
+            Sub(app, main, dialogs)
+                Dim pid = PlaceTwoLoops(app)(1)
+                pid.ProportionalBand.Value = 6.5
+                pid.IntegralTime.Value = 120
+                pid.ReverseAction.Value = True
+                pid.ConfigureDevice(app.DevicePlatform) ' as the monitoring window's Apply writes them
+                pid.ProportionalBand.Value = 9
+                pid.IntegralTime.Value = 60
+                pid.ReverseAction.Value = False
 
-                    ' Synchronize, Upload from device, as the wizard runs it.
-                    Dim manager = New Braretix.Gpl.Model.Synchronization.DefaultSynchronizationManagerCreator().CreateSynchronizationManager(app.DevicePlatform)
-                    manager.SetResourceManager(app.ProjectManager.Project.ResourceManager)
-                    manager.Direction = Braretix.Gpl.Model.Configuration.SynchronizationDirection.UploadFromDevice
-                    manager.InitializeTasks()
-                    manager.Run()
-                    Dim failed = manager.Tasks.Where(Function(t) t.HasBeenRun AndAlso Not t.RunResult.Success).Select(Function(t) t.TaskName & ": " & t.RunResult.Exception.ToString()).ToList()
-                    Assert.True(failed.Count = 0, String.Join(Environment.NewLine, failed))
+                ' Synchronize, Upload from device, as the wizard runs it.
+                Dim manager = New Braretix.Gpl.Model.Synchronization.DefaultSynchronizationManagerCreator().CreateSynchronizationManager(app.DevicePlatform)
+                manager.SetResourceManager(app.ProjectManager.Project.ResourceManager)
+                manager.Direction = Braretix.Gpl.Model.Configuration.SynchronizationDirection.UploadFromDevice
+                manager.InitializeTasks()
+                manager.Run()
+                Dim failed = manager.Tasks.Where(Function(t) t.HasBeenRun AndAlso Not t.RunResult.Success).Select(Function(t) t.TaskName & ": " & t.RunResult.Exception.ToString()).ToList()
+                Assert.True(failed.Count = 0, String.Join(Environment.NewLine, failed))
 
-                    Assert.Equal(6.5, CDbl(pid.ProportionalBand.Value))
-                    Assert.Equal(120.0, CDbl(pid.IntegralTime.Value))
-                    Assert.True(CBool(pid.ReverseAction.Value))
-                End Sub)
-        Finally
-            standIn.Kill()
-        End Try
+                Assert.Equal(6.5, CDbl(pid.ProportionalBand.Value))
+                Assert.Equal(120.0, CDbl(pid.IntegralTime.Value))
+                Assert.True(CBool(pid.ReverseAction.Value))
+            End Sub)
     End Sub
 
     <Fact>

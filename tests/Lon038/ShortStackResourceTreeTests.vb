@@ -26,14 +26,7 @@ Public Class ShortStackResourceTreeTests
         Dim port As Integer
         Dim standIn = StartBcpStandIn(port, "LonStandIn.xml")
         Try
-            AddRenameAndSave(Function()
-                                 Dim handler As New LonAXConnectionHandler()
-                                 CType(handler, IDirectConnectionHandler).Initialize()
-                                 For Each entry In {({"txtAddress", "127.0.0.1"}), ({"txtPort", port.ToString()}), ({"txtUsername", "admin"}), ({"txtPassword", "admin"})}
-                                     handler.Controls.Find(entry(0), True).Single().Text = entry(1)
-                                 Next
-                                 Return handler
-                             End Function)
+            AddRenameAndSave(ShortStackPidLoopTests.LonWorksAX(port))
         Finally
             standIn.Kill()
         End Try
