@@ -26,4 +26,23 @@ Public Class BleRoomDeviceOnIPTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub EachBleRoomDeviceSendsItsConfigurationToItsOwnFile()
+        Using session As New EmulatorGfxSession("BraretixEmulatorDeviceRunner.exe", "-m Emulator -a 127.0.0.1 -p {0}", "RALNEZO.Gpl.*SmartSense*.dll")
+            Dim sheet = session.App.ProjectManager.Project.Documents.OfType(Of DrawingDocument)().First()
+            For i = 1 To 2
+                Dim roomDevice = CType(New SmartSenseModule().Clone(), Block), value As New IP.BacnetIPAnalogValue()
+                sheet.Shapes.Add(roomDevice)
+                sheet.Shapes.Add(value)
+                Block.CreateLink(roomDevice.OutputPorts("SpaceTemp"), value.InputPorts("Input"))
+            Next
+            Assert.True(session.App.CompileProject(True, True, True)) ' Build And Send
+            Dim folder = Path.Combine(session.Home, ".config", "Braretix", "Emulator", "Emulator", "bacnet", "configuration", "smartSenseModules")
+            For number = 1 To 2
+                Assert.Contains("<ResourceNumber>" & number & "</ResourceNumber>", File.ReadAllText(Path.Combine(folder, "ssm" & number & ".xml")))
+            Next
+            Assert.Empty(session.Dialogs)
+        End Using
+    End Sub
+
 End Class

@@ -897,6 +897,7 @@ Public Class LogicalTreeResource
     ''' </summary>
     Private Function GetTreeDataFromDevice(ByVal platform As Platforms.Platform) As String
         Dim filePath = GetResourceDeviceFilePath(platform, Me)
+        If String.IsNullOrEmpty(filePath) Then Return New LogicalTree().ToJson() ' the device template gives the tree no file
 
         Dim content() As Byte
         Try
@@ -1049,7 +1050,8 @@ Public Class LogicalTreeResource
 
     Protected Overloads Overrides Function BuildDeviceFileEntries() As List(Of IDeviceFileEntry)
         Dim result = MyBase.BuildDeviceFileEntries()
-        result.Add(CreateDeviceFileEntryForDataTreeCrc(GetDataTreeCrc()))
+        Dim crcEntry = CreateDeviceFileEntryForDataTreeCrc(GetDataTreeCrc())
+        If crcEntry IsNot Nothing Then result.Add(crcEntry)
         Return result
     End Function
 
