@@ -9,14 +9,7 @@ Public Class BleRoomDeviceOnIPTests
     <Fact>
     Public Sub ThreeBleRoomDevicesTakeTheirOwnModulesAndAreBuiltAndSent()
         Using session As New EmulatorGfxSession("BraretixEmulatorDeviceRunner.exe", "-m Emulator -a 127.0.0.1 -p {0}", "RALNEZO.Gpl.*SmartSense*.dll")
-            Dim sheet = session.App.ProjectManager.Project.Documents.OfType(Of DrawingDocument)().First()
-            For i = 1 To 3
-                Dim roomDevice = CType(New SmartSenseModule().Clone(), Block) ' as the drop copies the toolbox's block
-                Dim value As New IP.BacnetIPAnalogValue()
-                sheet.Shapes.Add(roomDevice)
-                sheet.Shapes.Add(value)
-                Block.CreateLink(roomDevice.OutputPorts("SpaceTemp"), value.InputPorts("Input"))
-            Next
+            DropRoomDevices(session, 3)
 
             Dim modules = session.App.ProjectManager.Project.ResourceManager.GetResources(Of SmartSenseModuleResource)(True)
             Assert.Equal({0, 1, 2}, modules.Select(Function(m) m.Index))
@@ -29,13 +22,7 @@ Public Class BleRoomDeviceOnIPTests
     <Fact>
     Public Sub EachBleRoomDeviceSendsItsConfigurationToItsOwnFile()
         Using session As New EmulatorGfxSession("BraretixEmulatorDeviceRunner.exe", "-m Emulator -a 127.0.0.1 -p {0}", "RALNEZO.Gpl.*SmartSense*.dll")
-            Dim sheet = session.App.ProjectManager.Project.Documents.OfType(Of DrawingDocument)().First()
-            For i = 1 To 2
-                Dim roomDevice = CType(New SmartSenseModule().Clone(), Block), value As New IP.BacnetIPAnalogValue()
-                sheet.Shapes.Add(roomDevice)
-                sheet.Shapes.Add(value)
-                Block.CreateLink(roomDevice.OutputPorts("SpaceTemp"), value.InputPorts("Input"))
-            Next
+            DropRoomDevices(session, 2)
             Assert.True(session.App.CompileProject(True, True, True)) ' Build And Send
             Dim folder = Path.Combine(session.Home, ".config", "Braretix", "Emulator", "Emulator", "bacnet", "configuration", "smartSenseModules")
             For number = 1 To 2
@@ -43,6 +30,18 @@ Public Class BleRoomDeviceOnIPTests
             Next
             Assert.Empty(session.Dialogs)
         End Using
+    End Sub
+
+    ''' <summary>Room devices dropped on the sheet, each linked to an analog value of its space temperature.</summary>
+    Private Shared Sub DropRoomDevices(session As EmulatorGfxSession, count As Integer)
+        Dim sheet = session.App.ProjectManager.Project.Documents.OfType(Of DrawingDocument)().First()
+        For i = 1 To count
+            Dim roomDevice = CType(New SmartSenseModule().Clone(), Block) ' as the drop copies the toolbox's block
+            Dim value As New IP.BacnetIPAnalogValue()
+            sheet.Shapes.Add(roomDevice)
+            sheet.Shapes.Add(value)
+            Block.CreateLink(roomDevice.OutputPorts("SpaceTemp"), value.InputPorts("Input"))
+        Next
     End Sub
 
 End Class
