@@ -374,17 +374,17 @@ Partial Public Class SchedulerApplication
     End Function
 
     Private Sub ResetEnumItemsVisibilities(ByVal index As ControlType)
-        ' With no selected data object, every menu below keeps its previous state.
-        If PlatForm Is Nothing OrElse PlatForm.DataManager Is Nothing OrElse PlatForm.DataManager.SelectedDataObject Is Nothing Then Exit Sub
-
-        'Tool Disabled
-        ResetTypeOperationMenuEnability(TryCast(PlatForm.DataManager.SelectedDataObject, Schedule))
         If PlatForm Is Nothing OrElse Not PlatForm.RemovableFromDevice Then
             ToolBarsManager.Tools(FileMenu.Remove.ToString).SharedProps.Visible = False
         Else
             ToolBarsManager.Tools(FileMenu.Remove.ToString).SharedProps.Visible = True
             ToolBarsManager.Tools(RemoveMenu.RemoveCurrentItemFromDevice.ToString).SharedProps.Caption = String.Format("Current {0} from Device", If(index = UI.Enums.ControlType.ScheduleType, "Schedule", "Calendar"))
         End If
+        ' With no selected data object, every menu below keeps its previous state.
+        If PlatForm Is Nothing OrElse PlatForm.DataManager Is Nothing OrElse PlatForm.DataManager.SelectedDataObject Is Nothing Then Exit Sub
+
+        'Tool Disabled
+        ResetTypeOperationMenuEnability(TryCast(PlatForm.DataManager.SelectedDataObject, Schedule))
 
         ' Schedule mode offers import and save for schedules, and calendar mode offers them for
         ' calendars.

@@ -1119,19 +1119,17 @@ Public MustInherit Class PlatForm
 	''' Write all the data to the device
 	''' </summary>
     Protected Overridable Sub WriteAllDataToDevice()
-        ' Calendars occupy the start of this buffer and schedules follow at CalendarsLength. The
-        ' whole block goes to flash at CalendarsFlashOffset. With CalendarsLength 100 and
-        ' SchedulesLength 300, the buffer is 400 bytes and schedules fill bytes 100 to 399. Bytes
+        ' Calendars occupy the start of this buffer and schedules follow at their own flash offset,
+        ' where SaveScheduleToDevice writes them. The whole block goes to flash at
+        ' CalendarsFlashOffset. With offsets 19914 and 20814, schedules start at byte 900. Bytes
         ' that no object writes keep &HFF, the value the delete methods write.
-        Dim buffer = Tool.Array.GetArrayInitializedByValue(Of Byte)(Me.SchedulerDimension.SchedulesLength + Me.SchedulerDimension.CalendarsLength, &HFF)
+        Dim buffer = Tool.Array.GetArrayInitializedByValue(Of Byte)(Me.SchedulerDimension.SchedulesFlashOffset - Me.SchedulerDimension.CalendarsFlashOffset + Me.SchedulerDimension.SchedulesLength, &HFF)
         RaiseEvent PropertyChanged(Me, New Model.Events.PropertyChangedArgs(Me, $"Preparing calendars and schedules binary data", "", "ActionProgress"))
 
         Me.DataManager.Calendars.WriteData(buffer, 0)
         RaiseEvent PropertyChanged(Me, New Model.Events.PropertyChangedArgs(Me, $"Preparing calendars and schedules binary data", "", "ActionProgress"))
 
-        ' The schedule offset must equal CalendarsLength so the schedules land right after the
-        ' calendar region written above.
-        Me.DataManager.Schedules.WriteData(buffer, Me.SchedulerDimension.CalendarsLength)
+        Me.DataManager.Schedules.WriteData(buffer, Me.SchedulerDimension.SchedulesFlashOffset - Me.SchedulerDimension.CalendarsFlashOffset)
         RaiseEvent PropertyChanged(Me, New Model.Events.PropertyChangedArgs(Me, $"Sending binary data to device {Me.Device.Name}", "", "ActionProgress"))
 
         Me.DataManager.WriteBinaryArrayToDevice(buffer, Me.SchedulerDimension.CalendarsFlashOffset)
@@ -1145,7 +1143,7 @@ Public MustInherit Class PlatForm
     Public Sub DeleteAllDataFromDevice()
         ' Writing an all-&HFF buffer over the same range used by WriteAllDataToDevice removes
         ' every calendar and schedule in a single write.
-        Dim buffer = Tool.Array.GetArrayInitializedByValue(Of Byte)(Me.SchedulerDimension.SchedulesLength + Me.SchedulerDimension.CalendarsLength, &HFF)
+        Dim buffer = Tool.Array.GetArrayInitializedByValue(Of Byte)(Me.SchedulerDimension.SchedulesFlashOffset - Me.SchedulerDimension.CalendarsFlashOffset + Me.SchedulerDimension.SchedulesLength, &HFF)
         Me.DataManager.WriteBinaryArrayToDevice(buffer, Me.SchedulerDimension.CalendarsFlashOffset)
         Logger.Info("Deleted all schedules and calendars from device.")
         OnPropertyChanged(New Model.Events.PropertyChangedArgs(Me, $"Deleted all schedules and calendars from device to Xml file {Me.Device.Name}", "", "ActionProgress"))
@@ -1230,7 +1228,7 @@ Public MustInherit Class PlatForm
             OnPropertyChanged(New Model.Events.PropertyChangedArgs(Me, $"Reading binary data from device {Me.Device.Name}", "", "ActionProgress"))
             ' Reads the same range that WriteAllDataToDevice writes: calendars first, then
             ' schedules, starting at CalendarsFlashOffset.
-            Dim value = Me.DataManager.ReadBinaryArrayFromDevice(Me.SchedulerDimension.CalendarsFlashOffset, Me.SchedulerDimension.SchedulesLength + Me.SchedulerDimension.CalendarsLength)
+            Dim value = Me.DataManager.ReadBinaryArrayFromDevice(Me.SchedulerDimension.CalendarsFlashOffset, Me.SchedulerDimension.SchedulesFlashOffset - Me.SchedulerDimension.CalendarsFlashOffset + Me.SchedulerDimension.SchedulesLength)
             Me.DataManager.ReadDataFromDevice(value)
             OnPropertyChanged(New Model.Events.PropertyChangedArgs(Me, $"Calendars and schedules read from device {Me.Device.Name}", "", "ActionProgress"))
         Catch ex As Exception

@@ -356,13 +356,12 @@ Namespace Model.Data
         End Sub
 
         ''' <summary>
-        ''' The device layout differs from the flash image. Calendars start at 0 and schedules
-        ''' follow right after them. For example, with CalendarsLength 256, schedules start at byte
-        ''' 256 whatever SchedulesFlashOffset is.
+        ''' The device data is the flash image from CalendarsFlashOffset on: calendars start at 0 and
+        ''' schedules at SchedulesFlashOffset - CalendarsFlashOffset, 900 with offsets 19914 and 20814.
         ''' </summary>
         Public Sub ReadDataFromDevice(ByVal value As Byte())
             Me.Calendars.ReadData(value, 0)
-            Me.Schedules.ReadData(value, Me.SchedulerDimension.CalendarsLength)
+            Me.Schedules.ReadData(value, Me.SchedulerDimension.SchedulesFlashOffset - Me.SchedulerDimension.CalendarsFlashOffset)
         End Sub
 
         Private Sub AddScheduleHandler(ByVal value As Object)
