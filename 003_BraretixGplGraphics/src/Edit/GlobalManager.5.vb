@@ -585,7 +585,7 @@ Partial Public Class GlobalManager
 
             Select Case shape.TypeIndex
 
-                Case ShapeTypes.InputPort, ShapeTypes.OutputPort
+                Case ShapeTypes.SingleInputPort, ShapeTypes.SingleOutputPort
                     exportedPort = DirectCast(shape, SinglePort).GetPort.Invoke().LogicPort
                     ' Dictionary.Add throws if two port shapes share the same logic port.
                     exportedPorts.Add(exportedPort, DirectCast(shape, Block))

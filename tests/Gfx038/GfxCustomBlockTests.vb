@@ -1,0 +1,41 @@
+Imports System.Reflection
+Imports System.Windows.Forms
+Imports Braretix.Gpl.Model
+Imports Braretix.Gpl.Model.Shapes.Blocks
+Imports Braretix.Gpl.UI
+
+''' <summary>A custom block of GFX (038), opened in its view (003's GraphEdit), taking exported ports by Link To › Exported Input/Output.</summary>
+Public Class GfxCustomBlockTests
+
+    <Fact>
+    Public Sub BothInputsOfAddAndTheOutputOfMultiplyAreExportedAndEachDrawnOnce()
+        Using main As New Forms.Main()
+            main.Show()
+            Application.DoEvents()
+            Dim app = CType(GetType(Forms.Main).GetField("m_MainUI", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(main), GplApplication)
+            app.CreateNewProject(False)
+            Dim sheet = CType(app.ProjectManager.Project.Documents(0), DrawingDocument)
+            Dim add As New Add(), multiply As New Multiply() With {.Location = New Drawing.Point(240, 0)}
+            sheet.Shapes.Add(add)
+            sheet.Shapes.Add(multiply)
+            Block.CreateLink(CType(add.OutputPorts(0), IOutputPort), CType(multiply.InputPorts(0), IInputPort))
+            app.ProjectManager.ActivateDocument(sheet)
+            Dim controller = CType(app.ProjectManager.ActiveDocument, Documents.DrawingDocumentController)
+            controller.SelectedObjects = New Object() {add, multiply}
+            controller.EncapsulateSelectionInCustomBlock(False)
+            Dim custom = sheet.Shapes.OfType(Of CompositeBlock)().Single()
+            app.ProjectManager.ActivateDocument(custom) ' as View Content... opens it
+            controller = CType(app.ProjectManager.ActiveDocument, Documents.DrawingDocumentController)
+
+            controller.CreateExportedInput(CType(add.InputPorts(0), IInputPort))
+            controller.CreateExportedInput(CType(add.InputPorts(1), IInputPort))
+            controller.CreateExportedOutput(CType(multiply.OutputPorts(0), IOutputPort))
+            Application.DoEvents()
+            Dim view = CType(CType(controller.View, Control).Controls.Find("editor", True).Single(), Braretix.Gpl.Graphics.GraphEdit)
+            Dim drawn = view.Shapes.OfType(Of Braretix.Gpl.Graphics.Shapes.Blocks.SinglePort)().Select(Function(s) s.LogicPort)
+            Assert.Equal(3, custom.InputPorts.Count + custom.OutputPorts.Count)
+            Assert.Equal(custom.InputPorts.Cast(Of IPort)().Concat(custom.OutputPorts.Cast(Of IPort)()).OrderBy(Function(p) p.Name), drawn.OrderBy(Function(p) p.Name))
+        End Using
+    End Sub
+
+End Class
