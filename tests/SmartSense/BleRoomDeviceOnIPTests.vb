@@ -7,7 +7,7 @@ Imports Braretix.Gpl.Model.Shapes.Blocks.IP.SmartSense
 Public Class BleRoomDeviceOnIPTests
 
     <Fact>
-    Public Sub ThreeBleRoomDevicesTakeTheirOwnModulesAndAreBuiltAndSent()
+    Public Sub ThreeBleRoomDevicesTakeTheirOwnModulesAndAreBuiltAndSentEachToItsOwnFile()
         Using session As New EmulatorGfxSession("BraretixEmulatorDeviceRunner.exe", "-m Emulator -a 127.0.0.1 -p {0}", "RALNEZO.Gpl.*SmartSense*.dll")
             DropRoomDevices(session, 3)
 
@@ -15,17 +15,8 @@ Public Class BleRoomDeviceOnIPTests
             Assert.Equal({0, 1, 2}, modules.Select(Function(m) m.Index))
             Assert.All(modules, Sub(m) Assert.IsType(Of SmartSenseModule)(m.ResourceUsers.Single().User))
             Assert.True(session.App.CompileProject(True, True, True), String.Join(Environment.NewLine, session.App.DevicePlatform.Compiler.Output.Errors.Select(Function(e) e.Message)))
-            Assert.Empty(session.Dialogs)
-        End Using
-    End Sub
-
-    <Fact>
-    Public Sub EachBleRoomDeviceSendsItsConfigurationToItsOwnFile()
-        Using session As New EmulatorGfxSession("BraretixEmulatorDeviceRunner.exe", "-m Emulator -a 127.0.0.1 -p {0}", "RALNEZO.Gpl.*SmartSense*.dll")
-            DropRoomDevices(session, 2)
-            Assert.True(session.App.CompileProject(True, True, True)) ' Build And Send
             Dim folder = Path.Combine(session.Home, ".config", "Braretix", "Emulator", "Emulator", "bacnet", "configuration", "smartSenseModules")
-            For number = 1 To 2
+            For number = 1 To 3
                 Assert.Contains("<ResourceNumber>" & number & "</ResourceNumber>", File.ReadAllText(Path.Combine(folder, "ssm" & number & ".xml")))
             Next
             Assert.Empty(session.Dialogs)
