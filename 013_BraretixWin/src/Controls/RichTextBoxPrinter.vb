@@ -132,6 +132,8 @@ Namespace Controls
                 Dim fitted, lines As Integer, whole As New StringFormat(StringFormatFlags.LineLimit)
                 e.Graphics.MeasureString(m_TextBox.Text.Substring(m_CurrentCharacter), m_TextBox.Font, area.Size, whole, fitted, lines)
                 e.Graphics.DrawString(m_TextBox.Text.Substring(m_CurrentCharacter, fitted), m_TextBox.Font, Brushes.Black, area, whole)
+                ' Line breaks alone left after the fitted lines (an RTF loaded here ends with one more than the typed text) start no page.
+                If m_TextBox.Text.Substring(m_CurrentCharacter + fitted).Trim(ControlChars.Lf) = "" Then fitted = m_TextBox.TextLength - m_CurrentCharacter
                 pos = New IntPtr(m_CurrentCharacter + fitted)
             End If
 
