@@ -1438,7 +1438,8 @@ Namespace Infragistics.Win.UltraWinToolbars
             Next
 
             If Ribbon.Visible Then
-                m_Menu = New ManagerMenuStrip() With {.Dock = DockStyle.Top, .Text = "Ribbon"}
+                ' The tabs and tools flow onto further rows where the window is narrower than they are (a tool shown by its caption is wide).
+                m_Menu = New ManagerMenuStrip() With {.Dock = DockStyle.Top, .Text = "Ribbon", .LayoutStyle = ToolStripLayoutStyle.Flow}
                 Dim am = Ribbon.ApplicationMenu
                 If am.ToolAreaLeft.Tools.Count + am.ToolAreaRight.Tools.Count + am.FooterToolbar.Tools.Count > 0 Then
                     Dim file As New ToolStripMenuItem(Ribbon.FileMenuButtonCaption)

@@ -26,4 +26,16 @@ Public Class PrintPagesAndTopStripTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub EveryToolOfTheTopStripIsShownOnIt()
+        Using main As New Forms.Main()
+            main.Show()
+            Application.DoEvents()
+            ' Tabs, quick access and tab item tools (Help Contents, About), each where a click reaches it, on the screen.
+            Dim strip = main.MainMenuStrip
+            Assert.True(Screen.FromControl(main).Bounds.Contains(strip.RectangleToScreen(strip.ClientRectangle)))
+            Assert.All(strip.Items.Cast(Of ToolStripItem)().Where(Function(i) i.Available), Sub(i) Assert.True(i.Placement = ToolStripItemPlacement.Main AndAlso strip.ClientRectangle.Contains(i.Bounds), i.Text))
+        End Using
+    End Sub
+
 End Class
