@@ -30,6 +30,7 @@ Public Class PrintPagesAndTopStripTests
     Public Sub EveryToolOfTheTopStripIsShownOnIt()
         Using main As New Forms.Main()
             main.Show()
+            main.Location = Drawing.Point.Empty ' Mono places each new window further down and right
             Application.DoEvents()
             ' Tabs, quick access and tab item tools (Help Contents, About), each where a click reaches it, on the screen.
             Dim strip = main.MainMenuStrip
