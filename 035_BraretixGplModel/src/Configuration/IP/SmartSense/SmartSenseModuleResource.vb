@@ -88,7 +88,7 @@ Namespace Configuration.IP.SmartSense
             ' already added, so this must stay after MyBase.InitializeProperties.
             Me.Properties.Insert(Me.Properties.IndexOf(ObjectDescription), New ReflectionMemberProperty(Of String)(Me, "ObjectName", "Name"))
             Me.Properties.Add(New GenericProperty(Of SmartSenseModelType)(Me, "ModelType"))
-            Me.Properties.Add(New GenericProperty(Of Integer)(Me, "Configuration"))
+            Me.Properties.Add(New GenericProperty(Of Integer)(Me, "Configuration", -1))
             Me.Properties.Add(New GenericProperty(Of Integer)(Me, "MacAddress"))
             Me.Properties.Add(New PropertyWithUnits(Of Single)(Me, "SensorTemperatureOffset", EngineeringUnits.DegreeCelsiusDifference))
             Me.Properties.Add(New PropertyWithUnits(Of Integer)(Me, "LuxOffset", EngineeringUnits.Lux))

@@ -910,12 +910,13 @@ Namespace Shapes.Blocks.IP.SmartSense
         End Sub
 
         ''' <summary>
-        ''' Builds the ports the resource gives this block and fails when two of them share a name.
+        ''' Builds the ports the resource gives this block and fails when two of its inputs, or two
+        ''' of its outputs, share a name (a read/write value has an input and an output of one name).
         ''' </summary>
         Public Sub ValidateDuplicatePortNames(ByVal resource As SmartSenseModuleResource)
             UpdateDynamicPorts(resource)
 
-            Dim duplicate = Me.InputPorts.Cast(Of IPort)().Concat(Me.OutputPorts.Cast(Of IPort)()).GroupBy(Function(p) p.Name, StringComparer.InvariantCultureIgnoreCase).FirstOrDefault(Function(g) g.Count() > 1)
+            Dim duplicate = Me.InputPorts.Cast(Of IPort)().GroupBy(Function(p) p.Name, StringComparer.InvariantCultureIgnoreCase).Concat(Me.OutputPorts.Cast(Of IPort)().GroupBy(Function(p) p.Name, StringComparer.InvariantCultureIgnoreCase)).FirstOrDefault(Function(g) g.Count() > 1)
             If duplicate IsNot Nothing Then
                 Throw New InvalidConfigurationException(String.Format("More than one port of {0} is named {1}.", resource.ObjectName.Value, duplicate.Key), Nothing, Braretix.Gpl.Model.Compilation.ErrorSeverity.Error)
             End If

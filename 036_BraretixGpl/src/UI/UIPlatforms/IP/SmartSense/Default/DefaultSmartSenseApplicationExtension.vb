@@ -26,6 +26,7 @@ Public Class DefaultSmartSenseApplicationExtension
 	Private Sub Register() Implements IApplicationExtension.Register
     Platform.RegisterPlatformExtension(GetType(IPPlatform), GetType(Global.Braretix.Gpl.Model.Platforms.IP.SmartSense.Default.DefaultSmartSensePlatformExtension))
     UIPlatform.RegisterPlatformExtension(GetType(IPUIPlatform), GetType(DefaultSmartSenseUIPlatformExtension))
+    Global.Braretix.Gpl.Model.Configuration.IP.SmartSense.Compilation.SmartSenseConfigurationCompiler.RegisterExtension(GetType(Global.Braretix.Gpl.Model.Configuration.IP.SmartSense.Compilation.Default.DefaultSmartSenseConfigurationCompilerExtension))
 	End Sub
 
 	Private Sub Unregister() Implements IApplicationExtension.Unregister
