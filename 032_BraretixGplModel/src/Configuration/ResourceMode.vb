@@ -162,7 +162,9 @@ Public Enum ResourceMode
     ''' unused, as the user adds them in the tree; the ComSensor, Multi Sensor and sunblind output objects'
     ''' modes (CanBoth, DeltaResource, OutputPhysical) let their owners create them inactive. All, Include and Exclusive
     ''' (the ComSensor, Multi Sensor, hardware input, trend log… modes) allow several indexes and resources, so each
-    ''' block takes the next free index.
+    ''' block takes the next free index. IP and Standalone (the SmartSense advanced and simple configurations', the PID
+    ''' loop's analog values' and the subnet extension's modes) do too, and let them stay in the project unused or
+    ''' inactive, as the user adds configurations and extensions in the tree and a PID loop creates its values inactive.
     ''' </summary>
     Advanced                        = 1 * 2 ^ 11 Or InactiveAllowed
     AlarmingClient                  = 2 * 2 ^ 11
@@ -185,7 +187,7 @@ Public Enum ResourceMode
     FileSystemClient                = 19 * 2 ^ 11 Or InactiveAllowed
     Finalizable                     = 20 * 2 ^ 11
     GreenLine                       = 21 * 2 ^ 11
-    IP                              = 22 * 2 ^ 11
+    IP                              = 22 * 2 ^ 11 Or InactiveAllowed Or MultipleIndexesAndResources
     IPNetwork                       = 23 * 2 ^ 11
     Include                         = 24 * 2 ^ 11 Or MultipleIndexesAndResources
     IsWriteableViaInputPortSet      = 25 * 2 ^ 11
@@ -216,7 +218,7 @@ Public Enum ResourceMode
     SandboxHardwareIPModule         = 48 * 2 ^ 11
     Service                         = 49 * 2 ^ 11
     ShowAsBlock                     = 50 * 2 ^ 11
-    Standalone                      = 51 * 2 ^ 11
+    Standalone                      = 51 * 2 ^ 11 Or InactiveAllowed Or MultipleIndexesAndResources
     Standard                        = 52 * 2 ^ 11
     System                          = 53 * 2 ^ 11
     TestingConfiguration            = 54 * 2 ^ 11

@@ -359,6 +359,7 @@ Namespace Configuration.IP.SmartSense
 #End Region
 
 #Region "private fields"
+        <NonSerialized>
         Private ReadOnly m_ConfigurationDataXmlWrittingMonitor As New Braretix.Shared.Runtime.ConcurrentExecutionScopeMonitor()
         Private ReadOnly Property ConfigurationDataXmlWrittingMonitor As Braretix.Shared.Runtime.ConcurrentExecutionScopeMonitor
             Get
@@ -374,6 +375,7 @@ Namespace Configuration.IP.SmartSense
                 Return ConfigurationDataXmlWrittingMonitor.CurrentlyWithinScope
             End Get
         End Property
+        <NonSerialized>
         Private ReadOnly m_CompilableDataXmlWrittingMonitor As New Braretix.Shared.Runtime.ConcurrentExecutionScopeMonitor()
         Private ReadOnly Property CompilableDataXmlWrittingMonitor As Braretix.Shared.Runtime.ConcurrentExecutionScopeMonitor
             Get

@@ -859,6 +859,14 @@ Namespace Configuration.IP.SmartSense
             Return Me.ResourceManager.GetRelationsAsSource(Me, GetType(SmartSenseObjectResource)).Select(Function(r) DirectCast(r.ToResource, SmartSenseObjectResource)).ToList
         End Function
         ''' <summary>
+        ''' The module's inputs belong to it: they are deleted with it.
+        ''' </summary>
+        Public Overrides Sub Delete()
+            Dim inputResources As List(Of SmartSenseObjectResource) = If(Me.ResourceManager Is Nothing, New List(Of SmartSenseObjectResource), GetInputResources())
+            MyBase.Delete()
+            inputResources.ForEach(Sub(inputResource) inputResource.Delete())
+        End Sub
+        ''' <summary>
         ''' An existing input is returned even when the current model no longer supports its type. A
         ''' new input is created only when autoCreate is set and the type is supported. Otherwise
         ''' the result is Nothing.

@@ -85,9 +85,9 @@ Namespace UI.UIPlatforms.IP.SmartSense.Default
     Private Sub OnAddSimpleConfiguration(ByVal action As Network.Win.ObjectTree.DisplayableObjectAction,
                                          ByVal obj As Network.Win.ObjectTree.IDisplayableObject)
 
-      ' Create a default simple configuration
+      ' Create a default simple configuration, a new one: a configuration no module uses yet keeps its slot
       Dim newConfig As SmartSenseSimpleConfigurationResource =
-        Platform.Application.ProjectManager.Project.ResourceManager.CreateNextResource(GetType(SmartSenseSimpleConfigurationResource))
+        Platform.Application.ProjectManager.Project.ResourceManager.CreateNextResource(GetType(SmartSenseSimpleConfigurationResource), Nothing, String.Empty, True)
 
       ' When the parent has no children, the lookup and the selection request are skipped.
       If obj.DisplayableObjects.Count > 0 Then

@@ -120,6 +120,8 @@ Namespace Global.Braretix.Gpl.UI.UIPlatforms.IP.SmartSense
                End If
 
                Dim configurationsGroup As New IPDisplayableResourceGroup(ssGroup, "Configurations", Platform.ResolveSurrogateType(Of SmartSenseConfigurationResource)(), projectManager.Project.ResourceManager)
+               ' The group's type is abstract: configurations come from the typed add actions (Add Simple Configuration).
+               configurationsGroup.SupportsAdd = False
 
                ssGroup.DisplayableObjects.Add(configurationsGroup)
 
