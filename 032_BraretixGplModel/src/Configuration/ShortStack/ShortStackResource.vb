@@ -37,8 +37,8 @@ Namespace Configuration.ShortStack
         ''' </summary>
         Public Overrides ReadOnly Property ConfigurationEndianness As Endianness
             Get
-                ' This applies to the binary file data only. Configuration properties are
-                ' converted as BigEndian when written and read.
+                ' This applies to the binary file data only. Configuration properties take
+                ' their value's bytes as its nodes hold them, in the device's order.
                 Return Endianness.LittleEndian
             End Get
         End Property
@@ -272,9 +272,9 @@ Namespace Configuration.ShortStack
         ''' Sets the configuration property data to write.
         ''' </summary>
         Public Overridable Sub SetConfigurationPropertyDataToWrite(ByVal configurationProperty As IConfigurationProperty, ByVal resourceProperty As ResourceProperty)
-            ' Bytes are produced BigEndian, matching the BigEndian used when reading them back in
-            ' ReadConfigurationFromDevice, not the LittleEndian of the file data.
-            CType(configurationProperty, ILonDataObject).RawValue = resourceProperty.GetBinaryData(Endianness.BigEndian)
+            ' The value's bytes as its nodes hold them (the device's order, field by field), as
+            ' ReadConfigurationFromDevice takes them back.
+            CType(configurationProperty, ILonDataObject).RawValue = resourceProperty.GetBinaryData(Endianness.LittleEndian)
         End Sub
 
         ''' <summary>
@@ -330,7 +330,7 @@ Namespace Configuration.ShortStack
                 nCpManager.Read(True)
 
                 For Each nDataObject In nDataObjectLookup
-                    nDataObject.Value.ResourceProperty.SetBinaryData(nDataObject.Key.RawValue, Endianness.BigEndian, False)
+                    nDataObject.Value.ResourceProperty.SetBinaryData(nDataObject.Key.RawValue, Endianness.LittleEndian, False)
                 Next
             End If
         End Sub

@@ -805,10 +805,10 @@ Namespace Configuration.ShortStack
 			configurationPropertyManager.Read(True)
 			m_Log.Trace("Finished reading CPs in batch.")
 
-			' Values are copied back as big-endian raw data (as they were written), and only after the whole batch has
+			' Values are copied back as little-endian raw data, and only after the whole batch has
 			' been read.
 			For Each item In configurationPropertyBindingDictionary
-				item.Value.ResourceProperty.SetBinaryData(item.Key.RawValue, Endianness.BigEndian, False)
+				item.Value.ResourceProperty.SetBinaryData(item.Key.RawValue, Endianness.LittleEndian, False)
 			Next
 
 			m_Log.Trace("Finished uploading CPs...")
