@@ -24,6 +24,7 @@ Public Class ShortStackConstantsTests
                 Next
                 sheet.Shapes.Add(setpointBlock)
                 Application.DoEvents()
+                ConfigureAndOK(app) ' the resource tree, which holds the controller's hardware inputs and outputs too
                 Dim constants = blocks.Select(Function(b) CType(b.IndexProperty.Resource, ShortStackObjectConstantResource)).ToList()
                 Dim setpoint = CType(setpointBlock.IndexProperty.Resource, ShortStackSetpointConstantResource)
                 Dim values = {21.5, -3.25, 1, 4}
@@ -76,6 +77,20 @@ Public Class ShortStackConstantsTests
                 Assert.Equal(6.0, CDbl(pid.ProportionalBand.Value))
                 Assert.Equal(240.0, CDbl(pid.IntegralTime.Value))
             End Sub)
+    End Sub
+
+    ''' <summary>The Constants viewer's Configure...: the resource tree, closed with OK.</summary>
+    Private Shared Sub ConfigureAndOK(app As GplApplication)
+        Dim poll As New Timer() With {.Interval = 100}
+        AddHandler poll.Tick, Sub()
+                                  Dim tree = Application.OpenForms.OfType(Of Braretix.Network.Win.ObjectTree.ObjectTreeDisplayer)().FirstOrDefault(Function(f) f.Visible)
+                                  If tree Is Nothing Then Return
+                                  poll.Stop()
+                                  CType(tree.Controls.Find("btnOK", True).Single(), Button).PerformClick()
+                              End Sub
+        poll.Start()
+        Dim viewer = app.ResourcesViewer.ResourceViewers.OfType(Of UIPlatforms.ResourceViewers.ResourceViewGrid)().Single(Function(v) v.ViewerName = "Constants")
+        GetType(UIPlatforms.ResourceViewers.ResourceViewGrid).GetMethod("OnContextMenuToolClicked", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(viewer, {viewer.GetContextMenuItem("Configure")})
     End Sub
 
     ''' <summary>Synchronize in one direction as the wizard runs it: the failed tasks' names and exceptions.</summary>
