@@ -70,7 +70,7 @@ Public Class PlugInsMainIPTests
                             Dim smartSense = groups.Single(Function(g) g.Actions.GetActionByKey("AddSimple") IsNot Nothing)
                             smartSense.Actions.GetActionByKey("AddSimple").InvokeAction(smartSense)
                             Application.DoEvents()
-                            Assert.Single(app.ProjectManager.Project.ResourceManager.GetResources(GetType(Braretix.Gpl.Model.Configuration.IP.SmartSense.Default.SmartSenseSimpleConfigurationResource), True))
+                            Assert.Equal(2, app.ProjectManager.Project.ResourceManager.GetResources(GetType(Braretix.Gpl.Model.Configuration.IP.SmartSense.Default.SmartSenseSimpleConfigurationResource), True).Count) ' the new module's default one and the added one
                         Catch ex As Exception
                             failure = ex
                         Finally

@@ -87,9 +87,10 @@ Public Class PlugInsMainIP2Tests
                     displayer.TreeManager = Nothing ' the tree is disposed once, with its Using
                 End Using
 
-                For Each resourceType In {GetType(IP2EnOceanDeviceResource), GetType(IP2MBusDeviceResource), GetType(IP2ByteLightGroupResource), GetType(IP2SmartSenseModuleResource), GetType(IP2SmartSenseSimpleConfigurationResource)}
+                For Each resourceType In {GetType(IP2EnOceanDeviceResource), GetType(IP2MBusDeviceResource), GetType(IP2ByteLightGroupResource), GetType(IP2SmartSenseModuleResource)}
                     Assert.True(app.ProjectManager.Project.ResourceManager.GetResources(resourceType, True).Count = 1, resourceType.Name & " was not added")
                 Next
+                Assert.Equal(2, app.ProjectManager.Project.ResourceManager.GetResources(GetType(IP2SmartSenseSimpleConfigurationResource), True).Count) ' the new module's default one and the added one
                 ' The toolbox pane shows the platform's default toolbox, less the blocks the platform does not support.
                 Dim toolbox = CType(app.Toolbox.Controls.Find("UltraExplorerBar1", True).Single(), Infragistics.Win.UltraWinExplorerBar.UltraExplorerBar)
                 Assert.Contains(toolbox.Groups.Cast(Of Infragistics.Win.UltraWinExplorerBar.UltraExplorerBarGroup)().SelectMany(Function(g) g.Items.Cast(Of Infragistics.Win.UltraWinExplorerBar.UltraExplorerBarItem)()),

@@ -67,7 +67,7 @@ Public Class SmartSenseTreeTests
     Private Shared Sub InTree(app As GplApplication, edit As Action(Of UIPlatforms.IP.IPResourceConfigurationManager))
         Const Flags As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Instance
         Using tree = CType(GetType(UIPlatforms.IP.IPUIPlatform).GetMethod("CreateResourceConfigurationManager", Flags).Invoke(app.UIPlatform, Nothing), UIPlatforms.IP.IPResourceConfigurationManager)
-            For Each extension In app.UIPlatform.GetPlatformExtensions().OfType(Of UIPlatforms.IP.IPUIPlatformExtension)()
+            For Each extension In app.UIPlatform.GetPlatformExtensions().OfType(Of UIPlatforms.IP.IPUIPlatformExtension)().GroupBy(Function(e) e.GetType().FullName).Select(Function(g) g.First()) ' each once, as the program registers them (earlier sessions of the run registered them again)
                 extension.CustomizeResourceTree(tree, app.ProjectManager)
             Next
             Dim displayer = CType(GetType(UIPlatforms.IP.IPUIPlatform).GetMethod("CreateObjectTreeDisplayer", Flags).Invoke(app.UIPlatform, Nothing), UIPlatforms.Common.CommonObjectTreeDisplayer)
