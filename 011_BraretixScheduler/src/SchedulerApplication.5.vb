@@ -419,6 +419,7 @@ Partial Public Class SchedulerApplication
         Me.ToolBarsManager.Tools(FileMenu.ConnectToDevice.ToString()).SharedProps.Enabled = value
         Me.ToolBarsManager.Tools(ToolIds.Save.ToString()).SharedProps.Enabled = value
         Me.ToolBarsManager.Tools(ToolIds.Import.ToString()).SharedProps.Enabled = value
+        Me.ToolBarsManager.Tools(ToolIds.Clear.ToString()).SharedProps.Enabled = value
         ' Every tool on this toolbar follows value, and this overrides the individual settings
         ' above.
         Dim enumerator As ToolEnumerator = Toolbar.Tools.GetEnumerator()
@@ -735,7 +736,7 @@ Partial Public Class SchedulerApplication
     ''' <remarks></remarks>
     Private Sub ComboBoxCurrentControlSelectedIndexChanged(ByVal sender As Object, ByVal e As EventArgs)
 
-        If Manual Then
+        If Manual OrElse ComboBoxCurrentControl.SelectedItem Is m_ComboBoxCurrentItem Then
             Return
         End If
 
@@ -778,6 +779,7 @@ Partial Public Class SchedulerApplication
                 Case Else
             End Select
         End If
+        m_ComboBoxCurrentItem = ComboBoxCurrentControl.SelectedItem
         ResetSelectedDataObject(CType(ComboBoxCurrentControl.SelectedItem, ComboBoxItem))
     End Sub
 

@@ -91,6 +91,8 @@ Partial Public Class SchedulerApplication
     Private Shared m_Instance As SchedulerApplication
     Private m_ControlType As ControlType = ControlType.CalendarType
     Private m_ComboBoxCurrentControl As ComboBox
+    ' The item whose object the editors show: picked again, it is not reloaded over the edits not yet kept in it.
+    Private m_ComboBoxCurrentItem As Object
     Private m_StateButtons As Dictionary(Of String, Win.Controls.Office2007StateButton) = New Dictionary(Of String, Win.Controls.Office2007StateButton)
     Private m_Controls As Dictionary(Of String, Control) = New Dictionary(Of String, Control)
 
@@ -673,6 +675,9 @@ Partial Public Class SchedulerApplication
 
             ResetMenuToolbarAvailabilities()
             UpdateServerLevelControls(False)
+            ' No device yet: File › Remove hidden and the status bar's "No Device", as after a device is left.
+            ResetEnumItemsVisibilities(ControlType)
+            UpdateConnectionStatus(True)
 
             'Allows override of skin appearance
             If CustomizablePropertyManager.Exists(Me.GetType(), "ChangeSkin") Then
