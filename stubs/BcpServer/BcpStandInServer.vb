@@ -392,6 +392,10 @@ Public Class BcpStandInServer
             value = objectProperties.FirstOrDefault(Function(x) CInt(x.Attribute("id")) = propertyId AndAlso If(CType(x.Attribute("index"), Integer?), -1) = index)
             If value IsNot Nothing Then Return FromHex(CStr(value.Attribute("value")))
         End SyncLock
+        ' A device object's clock: its Local_Date (56) and Local_Time (57) the file does not give are the machine's.
+        If objectType = 8 AndAlso instance = CInt(device.Attribute("did")) AndAlso (propertyId = 56 OrElse propertyId = 57) Then
+            Return Asn.AsnEncoder.Encode(If(propertyId = 56, CObj(DateInfo.FromSystemDate(Date.Now)), TimeInfo.FromSystemDate(Date.Now)))
+        End If
         errorClass = If(objectProperties.Any(), ErrorClass.Property, ErrorClass.Object)
         errorCode = If(objectProperties.Any(), ErrorCode.UnknownProperty, ErrorCode.UnknownObject)
         Return Nothing

@@ -5,7 +5,7 @@ Imports Braretix.Scheduler.UI.Enums
 
 ''' <summary>
 ''' The Scheduler (part 011) started with no device (its first connection dialog cancelled), and on the BCP stand-in's
-''' Controller1: File menu with no device, the schedule picked again in the list.
+''' Controller1: File menu with no device, the schedule picked again in the list, the device's clock and state.
 ''' </summary>
 Public Class NoDeviceAndIdleTests
 
@@ -56,6 +56,23 @@ Public Class NoDeviceAndIdleTests
                     ' The list's item picked again: the combo box raises its selection change for the same item
                     GetType(ComboBox).GetMethod("OnSelectedIndexChanged", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(app.ComboBoxCurrentControl, New Object() {EventArgs.Empty})
                     Assert.Single(week.GetAppointments())
+                End Using
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub TheDeviceClockIsReadAndTheDeviceStaysOnline()
+        RunSchedulerOnBcpStandIn(
+            Sub(port, form)
+                Using server As New BacnetObjectServer() With {.AutoLoadNetworkTree = True}
+                    server.Open(New IPEndPoint(IPAddress.Loopback, port), "admin", "admin")
+                    Dim app = Braretix.Scheduler.SchedulerApplication.Instance
+                    app.ConnectToDevice(server.Networks("BACnet").DeviceFolders("Floor 1").Devices("Controller1"), False, False, False)
+                    Dim platform = app.PlatForm
+                    ' A tick of the timer that reads the device's clock
+                    GetType(Braretix.Scheduler.PlatForms.PlatForm).GetMethod("m_DeviceTimeTimer_Elapsed", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(platform, New Object() {Nothing, Nothing})
+                    Assert.False(String.IsNullOrEmpty(platform.DeviceTime))
+                    Assert.True(platform.DeviceIsConfigOnline)
                 End Using
             End Sub)
     End Sub
