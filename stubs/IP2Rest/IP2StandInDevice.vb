@@ -58,7 +58,8 @@ Public Class IP2StandInDevice
                 Case method = "POST" AndAlso path = "services/gfx/configuration/write"
                     Dim references As New JArray()
                     For Each reference As JToken In body("references")
-                        Execute("PUT", reference.Value(Of String)("url"), reference("body"), Nothing)
+                        ' a transient reference does not replace what its URI holds (an input's write of its module)
+                        If Not (If(reference.Value(Of Boolean?)("transient"), False) AndAlso m_Resources.ContainsKey(ResourcePath(reference.Value(Of String)("url")))) Then Execute("PUT", reference.Value(Of String)("url"), reference("body"), Nothing)
                         references.Add(New JObject(New JProperty("url", reference("url")), New JProperty("transient", If(reference("transient"), False))))
                     Next
                     m_Configurations(body.Value(Of String)("key")) = references
@@ -75,7 +76,10 @@ Public Class IP2StandInDevice
                     ' each configuration key with the URIs written under it
                     answer = New JObject(m_Configurations.Select(Function(c) New JProperty(c.Key, New JArray(c.Value.Select(Function(r) r("url"))))))
                 Case path.StartsWith("services/gfx/configuration/delete")
-                    m_Configurations.Remove(path.Substring("services/gfx/configuration/delete".Length).Trim("/"c))
+                    Dim key As String = path.Substring("services/gfx/configuration/delete".Length).Trim("/"c)
+                    ' what the configuration's own (not transient) references wrote goes with it
+                    If m_Configurations.ContainsKey(key) Then m_Configurations(key).Where(Function(r) Not r.Value(Of Boolean)("transient")).ToList().ForEach(Sub(r) m_Resources.Remove(ResourcePath(r.Value(Of String)("url"))))
+                    m_Configurations.Remove(key)
                 Case method = "POST" AndAlso path = "services/bacnet/local/objects/read-property-multiple"
                     answer = New JObject(New JProperty("results", New JArray(body("property-references").Select(Function(r) ReadProperty(r)))))
                 Case program.Success

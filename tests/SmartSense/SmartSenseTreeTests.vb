@@ -64,7 +64,7 @@ Public Class SmartSenseTreeTests
     End Sub
 
     ''' <summary>The resource tree as the platform's ShowObjectTree builds it, short of showing its (modal) window, edited, then OK.</summary>
-    Private Shared Sub InTree(app As GplApplication, edit As Action(Of UIPlatforms.IP.IPResourceConfigurationManager))
+    Friend Shared Sub InTree(app As GplApplication, edit As Action(Of UIPlatforms.IP.IPResourceConfigurationManager))
         Const Flags As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Instance
         Using tree = CType(GetType(UIPlatforms.IP.IPUIPlatform).GetMethod("CreateResourceConfigurationManager", Flags).Invoke(app.UIPlatform, Nothing), UIPlatforms.IP.IPResourceConfigurationManager)
             For Each extension In app.UIPlatform.GetPlatformExtensions().OfType(Of UIPlatforms.IP.IPUIPlatformExtension)()

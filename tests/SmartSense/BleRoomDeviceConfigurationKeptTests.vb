@@ -1,0 +1,48 @@
+Imports Braretix.Gpl.Model
+Imports Braretix.Gpl.Model.Configuration.IP.SmartSense
+Imports Braretix.Gpl.Model.Shapes.Blocks
+Imports Braretix.Gpl.Model.Shapes.Blocks.IP2.SmartSense
+Imports Braretix.Gpl.UI.UIPlatforms.Common.Configuration.ObjectTree
+
+''' <summary>What Build And Send of a BLE Room Device (037) leaves on the IP2 controller stand-in.</summary>
+Public Class BleRoomDeviceConfigurationKeptTests
+
+    <Fact>
+    Public Sub TheIP2ControllerKeepsTheModulesConfiguration()
+        Using files As New TempFolder(), session = EmulatorGfxSession.OnIP2StandIn(files, "*.IP2.dll")
+            Drop(session)
+            Assert.True(session.App.CompileProject(True, True, True)) ' Build And Send
+            Using client = session.Client()
+                Assert.Equal("1", Newtonsoft.Json.Linq.JObject.Parse(client.DownloadString(session.Url & "/v2/services/gfx/smartsense-module/1")).Value(Of String)("configuration"))
+            End Using
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ADeviceDeletedInTheTreeIsDeletedFromTheIP2Controller()
+        Using files As New TempFolder(), session = EmulatorGfxSession.OnIP2StandIn(files, "*.IP2.dll")
+            Dim device = CType(CType(Drop(session), ILimitedResource).IndexProperty.Resource, SmartSenseModuleResource)
+            Assert.True(session.App.CompileProject(True, True, True)) ' Build And Send
+            For Each shape In session.App.ProjectManager.Project.Documents.OfType(Of DrawingDocument)().First().Shapes.OfType(Of Block)().ToList()
+                shape.Remove() ' the blocks deleted first
+            Next
+            SmartSenseTreeTests.InTree(session.App, Sub(tree) CType(AllObjects(tree.DisplayableObjects).OfType(Of DisplayableResource)().Single(Function(d) d.Resource Is device), Braretix.Network.Win.ObjectTree.IRemovableObject).Remove(True))
+            Assert.True(session.App.CompileProject(True, True, True)) ' Build And Send
+            Using client = session.Client()
+                Assert.Throws(Of Net.WebException)(Function() client.DownloadString(session.Url & "/v2/services/gfx/smartsense-module/1")) ' 404
+            End Using
+        End Using
+    End Sub
+
+    ''' <summary>A BLE Room Device dropped on the sheet (a copy of the toolbox's block), its SpaceTemp linked to an analog value.</summary>
+    Private Shared Function Drop(session As EmulatorGfxSession) As Block
+        Dim sheet = session.App.ProjectManager.Project.Documents.OfType(Of DrawingDocument)().First()
+        Dim roomDevice = CType(New IP2SmartSenseModule().Clone(), Block)
+        Dim value As New IP2.IP2BacnetAnalogValue()
+        sheet.Shapes.Add(roomDevice)
+        sheet.Shapes.Add(value)
+        Block.CreateLink(roomDevice.OutputPorts("SpaceTemp"), value.InputPorts("Input"))
+        Return roomDevice
+    End Function
+
+End Class
