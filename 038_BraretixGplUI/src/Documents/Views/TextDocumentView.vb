@@ -45,7 +45,9 @@ Namespace Documents.Views
             ' While this flag is set, rtbText_TextChanged does not write back, so loading never
             ' marks the document as edited by itself.
             Try
-                rtbText.Rtf = CType(m_DocumentController.Document, Model.TextDocument).Text
+                ' Mono's RichTextBox reads the closing \par its Rtf writes after the last line as one more line (RichEdit
+                ' takes it as the text's end), so without it the text keeps its lines over save and reopen.
+                rtbText.Rtf = If(Type.GetType("Mono.Runtime") Is Nothing, CType(m_DocumentController.Document, Model.TextDocument).Text, System.Text.RegularExpressions.Regex.Replace(CType(m_DocumentController.Document, Model.TextDocument).Text, "\\par(\s*\}\s*)$", "$1"))
 
             Catch ex As Exception
                 ' Setting Rtf throws when the stored text is not valid RTF; it is then shown as
