@@ -1401,7 +1401,7 @@ Namespace Infragistics.Win.UltraWinToolbars
 
         ''' <summary>Makes the menu strip (ribbon tabs, application menu) and one tool strip per toolbar.</summary>
         Private Sub Build()
-            If m_Built OrElse m_Initializing OrElse m_Container Is Nothing Then Return
+            If m_Built OrElse m_Initializing OrElse m_Container Is Nothing OrElse m_Container.IsDisposed Then Return
             m_Built = True
             For Each t In Tools : t.SharedProps.Items.Clear() : Next
             If m_Menu IsNot Nothing Then
