@@ -191,7 +191,7 @@ Public MustInherit Class Port
 
     ''' <summary>
     ''' Model changes are ignored while the port has no parent. Bounds changes are dropped for Block
-    ''' parents and for any parent type not listed. For SubRoutine and Compound parents, the parent
+    ''' parents and for any parent type not listed. For SubRoutine, Compound and exported port parents, the parent
     ''' is resized and the event raised only when the bounds really differ. NewValue must then be a
     ''' Rectangle.
     ''' </summary>
@@ -202,7 +202,7 @@ Public MustInherit Class Port
                     Select Case Parent.TypeIndex
                         Case Edit.Enums.ShapeTypes.Block
                             Return
-                        Case Edit.Enums.ShapeTypes.SubRoutine, Edit.Enums.ShapeTypes.Compound
+                        Case Edit.Enums.ShapeTypes.SubRoutine, Edit.Enums.ShapeTypes.Compound, Edit.Enums.ShapeTypes.SingleInputPort, Edit.Enums.ShapeTypes.SingleOutputPort
                             Dim r As Rectangle = Parent.GetBounds
                             Dim newBounds As Rectangle = CType(e.NewValue, Rectangle)
                             If r <> newBounds Then
