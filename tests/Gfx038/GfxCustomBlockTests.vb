@@ -12,20 +12,9 @@ Public Class GfxCustomBlockTests
         Using main As New Forms.Main()
             main.Show()
             Application.DoEvents()
-            Dim app = CType(GetType(Forms.Main).GetField("m_MainUI", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(main), GplApplication)
-            app.CreateNewProject(False)
-            Dim sheet = CType(app.ProjectManager.Project.Documents(0), DrawingDocument)
-            Dim add As New Add(), multiply As New Multiply() With {.Location = New Drawing.Point(240, 0)}
-            sheet.Shapes.Add(add)
-            sheet.Shapes.Add(multiply)
-            Block.CreateLink(CType(add.OutputPorts(0), IOutputPort), CType(multiply.InputPorts(0), IInputPort))
-            app.ProjectManager.ActivateDocument(sheet)
-            Dim controller = CType(app.ProjectManager.ActiveDocument, Documents.DrawingDocumentController)
-            controller.SelectedObjects = New Object() {add, multiply}
-            controller.EncapsulateSelectionInCustomBlock(False)
-            Dim custom = sheet.Shapes.OfType(Of CompositeBlock)().Single()
-            app.ProjectManager.ActivateDocument(custom) ' as View Content... opens it
-            controller = CType(app.ProjectManager.ActiveDocument, Documents.DrawingDocumentController)
+            Dim add As Add = Nothing, multiply As Multiply = Nothing
+            Dim controller = OpenCustomBlockOfAddAndMultiply(main, add, multiply)
+            Dim custom = CType(controller.Document, CompositeBlock)
 
             controller.CreateExportedInput(CType(add.InputPorts(0), IInputPort))
             controller.CreateExportedInput(CType(add.InputPorts(1), IInputPort))
@@ -37,5 +26,22 @@ Public Class GfxCustomBlockTests
             Assert.Equal(custom.InputPorts.Cast(Of IPort)().Concat(custom.OutputPorts.Cast(Of IPort)()).OrderBy(Function(p) p.Name), drawn.OrderBy(Function(p) p.Name))
         End Using
     End Sub
+
+    ''' <summary>Encapsulates Add → Multiply of a new project's sheet in a custom block and opens it, as View Content... does.</summary>
+    Friend Shared Function OpenCustomBlockOfAddAndMultiply(main As Forms.Main, ByRef add As Add, ByRef multiply As Multiply) As Documents.DrawingDocumentController
+        Dim app = CType(GetType(Forms.Main).GetField("m_MainUI", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(main), GplApplication)
+        app.CreateNewProject(False)
+        Dim sheet = CType(app.ProjectManager.Project.Documents(0), DrawingDocument)
+        add = New Add() : multiply = New Multiply() With {.Location = New Drawing.Point(240, 0)}
+        sheet.Shapes.Add(add)
+        sheet.Shapes.Add(multiply)
+        Block.CreateLink(CType(add.OutputPorts(0), IOutputPort), CType(multiply.InputPorts(0), IInputPort))
+        app.ProjectManager.ActivateDocument(sheet)
+        Dim controller = CType(app.ProjectManager.ActiveDocument, Documents.DrawingDocumentController)
+        controller.SelectedObjects = New Object() {add, multiply}
+        controller.EncapsulateSelectionInCustomBlock(False)
+        app.ProjectManager.ActivateDocument(sheet.Shapes.OfType(Of CompositeBlock)().Single()) ' as View Content... opens it
+        Return CType(app.ProjectManager.ActiveDocument, Documents.DrawingDocumentController)
+    End Function
 
 End Class

@@ -8,7 +8,7 @@ Imports Braretix.Gpl.UI
 Public Class ProjectPrintTests
 
     ''' <summary>The window shown with a new project, as GFX starts.</summary>
-    Private Shared Function StartWithNewProject(main As Forms.Main) As GplApplication
+    Friend Shared Function StartWithNewProject(main As Forms.Main) As GplApplication
         main.Show()
         Application.DoEvents()
         Dim app = CType(GetType(Forms.Main).GetField("m_MainUI", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(main), GplApplication)
