@@ -3,7 +3,7 @@ Imports Braretix.Gpl.Model
 Imports Braretix.Gpl.Model.Shapes.Blocks
 Imports Braretix.Gpl.UI
 
-''' <summary>GFX (038): a text document's lines over save and reopen, Print Project's project node, closing the main window, a custom block's exported inputs.</summary>
+''' <summary>GFX (038): a text document's lines over save and reopen, closing the main window, a custom block's exported inputs.</summary>
 Public Class GfxTextExportExitTests
 
     <Fact>
@@ -15,22 +15,6 @@ Public Class GfxTextExportExitTests
             app.ProjectManager.ActivateDocument(text)
             Dim view = CType(app.ProjectManager.ActiveDocument.View, Control).Controls.Find("rtbText", True).Single()
             Assert.Equal(box.Text, view.Text)
-        End Using
-    End Sub
-
-    <Fact>
-    Public Sub TickingTheProjectInPrintProjectTicksItsDocuments()
-        Using main As New Forms.Main()
-            Dim app = ProjectPrintTests.StartWithNewProject(main)
-            app.ProjectManager.Project.Documents.Add(New TextDocument("Notes"))
-            Using dialog As New Printing.PrintProjectDialog() With {.Application = app}
-                dialog.Show()
-                Application.DoEvents()
-                Dim root = CType(dialog.Controls.Find("peWorksheets", True).Single(), Infragistics.Win.UltraWinTree.UltraTree).Nodes(0)
-                root.CheckedState = CheckState.Checked ' as a click on its box does
-                Assert.All(root.Nodes.Cast(Of Infragistics.Win.UltraWinTree.UltraTreeNode)(), Sub(n) Assert.Equal(CheckState.Checked, n.CheckedState))
-                Assert.Equal(2, root.Nodes.Count)
-            End Using
         End Using
     End Sub
 

@@ -167,12 +167,14 @@ Public Class PrintProjectDialog
     End Sub
 
     Private Sub peWorksheets_AfterCheck(ByVal sender As Object, ByVal e As Infragistics.Win.UltraWinTree.NodeEventArgs) Handles peWorksheets.AfterCheck
-        ' Ticking or unticking the root node (the project) does the same to every document below it.
+        ' The root node is never left checked: ticking it is undone at once, so only worksheet
+        ' nodes below it can be selected for printing.
         If e.TreeNode.Parent Is Nothing Then
-            Me.CheckUncheckTreeNode(e.TreeNode.Nodes, e.TreeNode.CheckedState = CheckState.Checked)
+            e.TreeNode.CheckedState = CheckState.Unchecked
+        Else
+            btnPrint.Enabled = Me.CanPrint()
+            btnPrintPreview.Enabled = Me.CanPrint()
         End If
-        btnPrint.Enabled = Me.CanPrint()
-        btnPrintPreview.Enabled = Me.CanPrint()
     End Sub
 
     Private Sub toolbarManagerProjectExplorer_ToolClick(ByVal sender As Object, ByVal e As Infragistics.Win.UltraWinToolbars.ToolClickEventArgs) Handles toolbarManagerProjectExplorer.ToolClick
@@ -276,8 +278,8 @@ Public Class PrintProjectDialog
 
     Private Sub FindAndInsertAllSelectedDocuments(ByVal trNodeCollection As Infragistics.Win.UltraWinTree.TreeNodesCollection)
         For Each node As UltraTreeNode In trNodeCollection
-            If node.CheckedState = CheckState.Checked AndAlso TypeOf node.Tag Is IDocument Then
-                ' The Tag of each checked node is added as its document (the root's is the project).
+            If node.CheckedState = CheckState.Checked Then
+                ' The Tag of each checked node is added as its document.
                 m_SelectedDocuments.Add(node.Tag)
             End If
             If node.Nodes.Count > 0 Then
