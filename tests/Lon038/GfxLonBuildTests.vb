@@ -102,8 +102,6 @@ Public Class GfxLonBuildTests
     ''' picked as the device prompt picks it; a window the program opens is closed and its title handed to the action.
     ''' </summary>
     Friend Shared Sub WithGfxOn(deviceName As String, connection As Func(Of IDirectConnectionHandler), action As Action(Of GplApplication, Forms.Main, List(Of String)))
-        ' The Config files beside the program (the ShortStack hardware inputs' thermistors), looked up before the domain is given its program.
-        Braretix.Gpl.Model.GeneralSettings.ConfigurationFilesBaseDirectory = Path.Combine(ProgramRun.Beside(""), "Config")
         ' The LON XML device templates GFX's LON starter registers from the Templates\Lon folder beside the program.
         Braretix.Network.Data.Lon.LonXmlDeviceTemplateManager.RegisterTemplateFolder(Path.Combine(ProgramRun.Beside(""), "Templates", "Lon"))
         ' The LON starter's plug-in info takes the program's version: the domain is given a program as in LonConnectionTests.
