@@ -94,4 +94,21 @@ Public Module SchedulerWindow
             standIn.Kill()
         End Try
     End Sub
+
+    ''' <summary>RunSchedulerOnBcpStandIn with the application and the stand-in's Controller1 over BACnet AX, connected to first unless told not.</summary>
+    Public Sub RunSchedulerOnControllerOne(test As Action(Of Braretix.Scheduler.SchedulerApplication, Braretix.Network.Data.IDevice), Optional connect As Boolean = True)
+        RunSchedulerOnBcpStandIn(
+            Sub(port, form)
+                Using server As New Braretix.Network.Data.Bacnet.BacnetObjectServer() With {.AutoLoadNetworkTree = True}
+                    server.Open(New System.Net.IPEndPoint(System.Net.IPAddress.Loopback, port), "admin", "admin")
+                    Dim app = Braretix.Scheduler.SchedulerApplication.Instance
+                    Dim controller = server.Networks("BACnet").DeviceFolders("Floor 1").Devices("Controller1")
+                    If connect Then
+                        app.ConnectToDevice(controller, False, False, False)
+                        Windows.Forms.Application.DoEvents()
+                    End If
+                    test(app, controller)
+                End Using
+            End Sub)
+    End Sub
 End Module

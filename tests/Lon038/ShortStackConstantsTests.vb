@@ -51,15 +51,10 @@ Public Class ShortStackConstantsTests
 
     <Fact>
     Public Sub ConfigurationPropertiesLandOnTheDeviceAndComeBackInItsOrder()
-        GfxLonBuildTests.WithGfxOn("Controller2", Nothing,
-            Sub(app, main, dialogs)
-                Dim sheet = app.ProjectManager.Project.Documents.OfType(Of Braretix.Gpl.Model.DrawingDocument)().First()
-                Dim output As New ShortStackNetworkVariableOutput(), loopBlock As New ShortStackPidLoop()
-                sheet.Shapes.Add(output)
-                sheet.Shapes.Add(loopBlock)
-                Application.DoEvents()
-                Dim nvo = CType(output.IndexProperty.Resource, ShortStackNetworkVariableOutputResource)
-                Dim pid = CType(loopBlock.IndexProperty.Resource, ShortStackPidResource)
+        ShortStackPidLoopTests.WithTwoLoopsOverLns(
+            Sub(app, loops)
+                Dim nvo = app.ProjectManager.Project.ResourceManager.GetResources(Of ShortStackNetworkVariableOutputResource)().Single(Function(r) r.Index = 0)
+                Dim pid = loops(0)
                 pid.ProportionalBand.Value = 6
                 pid.IntegralTime.Value = 240
                 pid.ConfigureDevice(app.DevicePlatform) ' as the monitoring window's Apply writes them

@@ -80,9 +80,8 @@ Public Class ShortStackPidLoopTests
 
     <Fact>
     Public Sub APidLoopsMonitoringWindowReopenedWithAutoRangeSavedOffShowsTheLoopsValuesInItsFirstWindow()
-        GfxLonBuildTests.WithGfxOn("Controller2", Nothing,
-            Sub(app, main, dialogs)
-                Dim loops = PlaceTwoLoops(app)
+        WithTwoLoopsOverLns(
+            Sub(app, loops)
                 Dim viewer = PidValues(app)
                 SelectRow(viewer, loops(0))
                 Dim first = OpenMonitor(viewer)
@@ -110,6 +109,11 @@ Public Class ShortStackPidLoopTests
                     window.Close()
                 End Try
             End Sub)
+    End Sub
+
+    ''' <summary>GFX on Controller2 over the LNS stand-in with PlaceTwoLoops' blocks placed: the action is given the loops they take.</summary>
+    Friend Shared Sub WithTwoLoopsOverLns(action As Action(Of GplApplication, List(Of ShortStackPidResource)))
+        GfxLonBuildTests.WithGfxOn("Controller2", Nothing, Sub(app, main, dialogs) action(app, PlaceTwoLoops(app)))
     End Sub
 
     ''' <summary>Two Pid Loop blocks placed on the first sheet, each controlling a network variable output from two network variable inputs (input and setpoint), with the loops they take.</summary>

@@ -1,7 +1,3 @@
-Imports System.Net
-Imports System.Windows.Forms
-Imports Braretix.Network.Data.Bacnet
-Imports Braretix.Scheduler.Model.Data.Bacnet
 Imports Braretix.Scheduler.Model.Enums
 
 ''' <summary>
@@ -12,49 +8,38 @@ Public Class RemoveFromDeviceTests
 
     <Fact>
     Public Sub CurrentScheduleRemovedFromDeviceIsEmptyAndTheOtherStaysWhole()
-        RunSchedulerOnBcpStandIn(
-            Sub(port, form)
-                Using server As New BacnetObjectServer() With {.AutoLoadNetworkTree = True}
-                    server.Open(New IPEndPoint(IPAddress.Loopback, port), "admin", "admin")
-                    Dim app = Braretix.Scheduler.SchedulerApplication.Instance
-                    app.ConnectToDevice(server.Networks("BACnet").DeviceFolders("Floor 1").Devices("Controller1"), False, False, False)
-                    Application.DoEvents()
-                    Dim platform = app.PlatForm
-                    For index = 0 To 1
-                        Dim schedule = CType(platform.DataManager.Schedules(index), BacnetSchedule)
-                        schedule.TypeValue = ScheduleType.Enumerated
-                        schedule.WeekSchedule.DaySchedules(DayOfWeek.Tuesday).DaySchedule.Add(New BacnetTimeValue(schedule, #8:00:00 AM#, 1))
-                    Next
-                    platform.WriteDataToDevice(DataCheckResults.NothingChanged)
+        RunSchedulerOnControllerOne(
+            Sub(app, controller)
+                Dim platform = app.PlatForm
+                For index = 0 To 1
+                    Dim schedule = CType(platform.DataManager.Schedules(index), Braretix.Scheduler.Model.Data.Bacnet.BacnetSchedule)
+                    schedule.TypeValue = ScheduleType.Enumerated
+                    schedule.WeekSchedule.DaySchedules(DayOfWeek.Tuesday).DaySchedule.Add(New Braretix.Scheduler.Model.Data.Bacnet.BacnetTimeValue(schedule, #8:00:00 AM#, 1))
+                Next
+                platform.WriteDataToDevice(DataCheckResults.NothingChanged)
 
-                    ' What Remove › Current Schedule from Device does on Yes
-                    platform.DeleteSchedulerBinaryObject(platform.DataManager.Schedules(0))
-                    platform.DataManager.Clear()
-                    platform.ReadDataFromDevice()
-                    ' The template's ten schedules, as GFX sends them by its memory map
-                    Assert.Equal(10, platform.DataManager.Schedules.Count)
-                    Assert.True(platform.DataManager.Schedules(0).IsEmpty())
-                    Dim other = platform.DataManager.Schedules(1)
-                    Assert.Equal(ScheduleType.Enumerated, other.TypeValue)
-                    Assert.Equal(1, other.WeekSchedule.DaySchedules(DayOfWeek.Tuesday).DaySchedule.Cast(Of Braretix.Scheduler.Model.Data.TimeValue)().Count(Function(t) Not t.EndOfPeriod))
-                End Using
+                ' What Remove › Current Schedule from Device does on Yes
+                platform.DeleteSchedulerBinaryObject(platform.DataManager.Schedules(0))
+                platform.DataManager.Clear()
+                platform.ReadDataFromDevice()
+                ' The template's ten schedules, as GFX sends them by its memory map
+                Assert.Equal(10, platform.DataManager.Schedules.Count)
+                Assert.True(platform.DataManager.Schedules(0).IsEmpty())
+                Dim other = platform.DataManager.Schedules(1)
+                Assert.Equal(ScheduleType.Enumerated, other.TypeValue)
+                Assert.Equal(1, other.WeekSchedule.DaySchedules(DayOfWeek.Tuesday).DaySchedule.Cast(Of Braretix.Scheduler.Model.Data.TimeValue)().Count(Function(t) Not t.EndOfPeriod))
             End Sub)
     End Sub
 
     <Fact>
     Public Sub RemoveIsNotOfferedAfterTheDeviceIsLeft()
-        RunSchedulerOnBcpStandIn(
-            Sub(port, form)
-                Using server As New BacnetObjectServer() With {.AutoLoadNetworkTree = True}
-                    server.Open(New IPEndPoint(IPAddress.Loopback, port), "admin", "admin")
-                    Dim app = Braretix.Scheduler.SchedulerApplication.Instance
-                    Dim remove = app.ToolBarsManager.Tools(Braretix.Scheduler.UI.Enums.FileMenu.Remove.ToString()).SharedProps
-                    app.ConnectToDevice(server.Networks("BACnet").DeviceFolders("Floor 1").Devices("Controller1"), False, False, False)
-                    Assert.True(remove.Visible)
-                    ' File › Connect To Server leaves the device first; its dialog cancelled, no device follows
-                    app.ConnectToDevice(Nothing, False, False, False)
-                    Assert.False(remove.Visible)
-                End Using
+        RunSchedulerOnControllerOne(
+            Sub(app, controller)
+                Dim remove = app.ToolBarsManager.Tools(Braretix.Scheduler.UI.Enums.FileMenu.Remove.ToString()).SharedProps
+                Assert.True(remove.Visible)
+                ' File › Connect To Server leaves the device first; its dialog cancelled, no device follows
+                app.ConnectToDevice(Nothing, False, False, False)
+                Assert.False(remove.Visible)
             End Sub)
     End Sub
 

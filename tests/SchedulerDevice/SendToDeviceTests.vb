@@ -1,6 +1,3 @@
-Imports System.Net
-Imports System.Windows.Forms
-Imports Braretix.Network.Data.Bacnet
 Imports Braretix.Scheduler.Model.Data.Bacnet
 Imports Braretix.Scheduler.Model.Enums
 
@@ -12,28 +9,22 @@ Public Class SendToDeviceTests
 
     <Fact>
     Public Sub EffectivePeriodAndCalendarEntrySentToTheControllerAreReadBack()
-        RunSchedulerOnBcpStandIn(
-            Sub(port, form)
-                Using server As New BacnetObjectServer() With {.AutoLoadNetworkTree = True}
-                    server.Open(New IPEndPoint(IPAddress.Loopback, port), "admin", "admin")
-                    Dim app = Braretix.Scheduler.SchedulerApplication.Instance
-                    app.ConnectToDevice(server.Networks("BACnet").DeviceFolders("Floor 1").Devices("Controller1"), False, False, False)
-                    Application.DoEvents()
-                    Dim platform = app.PlatForm
-                    ' Enumerated with no enum of its own (a schedule's Type after its TypeCode is set so) defaults to an Occupancy value
-                    Dim convert = GetType(Braretix.Scheduler.SchedulerApplication).Assembly.GetType("Braretix.Scheduler.Tool.Convert")
-                    Assert.Equal("Occupancy", convert.GetMethod("GetDefaultValueByType").Invoke(Nothing, New Object() {ScheduleType.Enumerated, GetType(System.Enum)}).GetType().Name)
+        RunSchedulerOnControllerOne(
+            Sub(app, controller)
+                Dim platform = app.PlatForm
+                ' Enumerated with no enum of its own (a schedule's Type after its TypeCode is set so) defaults to an Occupancy value
+                Dim convert = GetType(Braretix.Scheduler.SchedulerApplication).Assembly.GetType("Braretix.Scheduler.Tool.Convert")
+                Assert.Equal("Occupancy", convert.GetMethod("GetDefaultValueByType").Invoke(Nothing, New Object() {ScheduleType.Enumerated, GetType(System.Enum)}).GetType().Name)
 
-                    app.ScheduleManager.ScheduleEffectiveDateRangeManager.CalendarEntryManager.DateTimeDateRangeStart.SetDate(New Date(2026, 12, 1))
-                    platform.DataManager.Calendars(0).CalendarEntries.Add(New BacnetCalendarEntry(New BacnetDateInfo(New Date(2026, 12, 30))))
-                    platform.WriteDataToDevice(DataCheckResults.NothingChanged)
+                app.ScheduleManager.ScheduleEffectiveDateRangeManager.CalendarEntryManager.DateTimeDateRangeStart.SetDate(New Date(2026, 12, 1))
+                platform.DataManager.Calendars(0).CalendarEntries.Add(New BacnetCalendarEntry(New BacnetDateInfo(New Date(2026, 12, 30))))
+                platform.WriteDataToDevice(DataCheckResults.NothingChanged)
 
-                    platform.DataManager.Clear()
-                    platform.ReadDataFromDevice()
-                    Dim start = platform.DataManager.Schedules(0).EffectivePeriod.StartDate
-                    Assert.Equal({1, 12, 2026 - 1900}, {start.Day, start.Month, start.Year})
-                    Assert.Equal(New Date(2026, 12, 30), platform.DataManager.Calendars(0).CalendarEntries.Single().Date.ToSystemDate())
-                End Using
+                platform.DataManager.Clear()
+                platform.ReadDataFromDevice()
+                Dim start = platform.DataManager.Schedules(0).EffectivePeriod.StartDate
+                Assert.Equal({1, 12, 2026 - 1900}, {start.Day, start.Month, start.Year})
+                Assert.Equal(New Date(2026, 12, 30), platform.DataManager.Calendars(0).CalendarEntries.Single().Date.ToSystemDate())
             End Sub)
     End Sub
 
