@@ -179,10 +179,17 @@ Namespace Echelon.LNS.Interop
         Public Property Scope As Short
         Public Property TypeName As String = String.Empty
         Public Property IsComplete As Boolean
+        ''' <summary>The type's index and size in its resource file, as Lookup finds them.</summary>
+        Friend Index, Size As Integer
 
-        ''' <summary>A type spec is complete once it names a program ID and a type.</summary>
+        ''' <summary>A type spec is complete once its type is found in the resource file of its scope and program ID (the types folder of the LonWorks folder beside the program).</summary>
         Public Sub Lookup()
-            IsComplete = Not String.IsNullOrEmpty(ProgramId) AndAlso Not String.IsNullOrEmpty(TypeName)
+            Dim folder As String = IO.Path.Combine(IO.Path.GetDirectoryName(GetType(LcaTypeSpec).Assembly.Location), "LonWorks", "types")
+            Dim type As Xml.Linq.XElement = (From file In IO.Directory.GetFiles(folder, "*.typ") Let root = Xml.Linq.XElement.Load(file)
+                                             Where CInt(root.Attribute("scope").Value) = Scope AndAlso String.Equals(root.Attribute("programId").Value.Replace(":", ""), ProgramId.Replace(":", ""), StringComparison.OrdinalIgnoreCase)
+                                             From t In root.Descendants("Type") Where t.Attribute("name").Value = TypeName Select t).FirstOrDefault()
+            IsComplete = type IsNot Nothing
+            If IsComplete Then Index = CInt(type.Attribute("id").Value) : Size = CInt(type.Attribute("size").Value)
         End Sub
     End Class
 
@@ -246,6 +253,12 @@ Namespace Echelon.LNS.Interop
             Set(value As LcaTypeSpec)
                 If Not IsChangeableType Then Throw New COMException("The type of '" & Name & "' cannot be changed.", &H80040000 Or 4070)
                 m_TypeSpec = value
+                ' The variable takes the type: a standard type's index, the type's size and its format.
+                SnvtId = If(value.Scope = 0, value.Index, 0)
+                Length = value.Size
+                ReDim Preserve Me.Value(Length - 1)
+                DefaultFormat = "#" & value.ProgramId.Replace(":", "") & "[" & value.Scope & "]." & value.TypeName
+                m_Format = Nothing
             End Set
         End Property
 

@@ -80,7 +80,7 @@ Public Class ShortStackConstantsTests
     End Sub
 
     ''' <summary>The Constants viewer's Configure...: the resource tree, closed with OK.</summary>
-    Private Shared Sub ConfigureAndOK(app As GplApplication)
+    Friend Shared Sub ConfigureAndOK(app As GplApplication)
         Dim poll As New Timer() With {.Interval = 100}
         AddHandler poll.Tick, Sub()
                                   Dim tree = Application.OpenForms.OfType(Of Braretix.Network.Win.ObjectTree.ObjectTreeDisplayer)().FirstOrDefault(Function(f) f.Visible)
@@ -94,7 +94,7 @@ Public Class ShortStackConstantsTests
     End Sub
 
     ''' <summary>Synchronize in one direction as the wizard runs it: the failed tasks' names and exceptions.</summary>
-    Private Shared Function Synchronize(app As GplApplication, direction As SynchronizationDirection) As List(Of String)
+    Friend Shared Function Synchronize(app As GplApplication, direction As SynchronizationDirection) As List(Of String)
         Dim manager = New Braretix.Gpl.Model.Synchronization.DefaultSynchronizationManagerCreator().CreateSynchronizationManager(app.DevicePlatform)
         manager.SetResourceManager(app.ProjectManager.Project.ResourceManager)
         manager.Direction = direction

@@ -710,7 +710,7 @@ Namespace Configuration.ShortStack.ViewModel
 	End Class
 
 	''' <summary>
-	''' Setpoint constant with six integer setpoints that share one range and one unit.
+	''' Setpoint constant with six setpoints that share one range and one unit.
 	''' </summary>
 	<ResourceBlockInfo(GetType(ShortStackSetpointConstant))> _
 	Public Class ShortStackSetpointConstantResourceViewModel
@@ -724,7 +724,7 @@ Namespace Configuration.ShortStack.ViewModel
 
 		<Category("LonWorks Properties")> _
 		<DisplayName("Occupied cool")> _
-		Public ReadOnly Property OccupiedCool() As PropertyWithUnits(Of Integer)
+		Public ReadOnly Property OccupiedCool() As PropertyWithUnits(Of Double)
 			Get
 				Return Me.Properties("OccupiedCool")
 			End Get
@@ -732,7 +732,7 @@ Namespace Configuration.ShortStack.ViewModel
 
 		<Category("LonWorks Properties")> _
 		<DisplayName("Standby cool")> _
-		Public ReadOnly Property StandbyCool() As PropertyWithUnits(Of Integer)
+		Public ReadOnly Property StandbyCool() As PropertyWithUnits(Of Double)
 			Get
 				Return Me.Properties("StandbyCool")
 			End Get
@@ -740,7 +740,7 @@ Namespace Configuration.ShortStack.ViewModel
 
 		<Category("LonWorks Properties")> _
 		<DisplayName("Unoccupied cool")> _
-		Public ReadOnly Property UnoccupiedCool() As PropertyWithUnits(Of Integer)
+		Public ReadOnly Property UnoccupiedCool() As PropertyWithUnits(Of Double)
 			Get
 				Return Me.Properties("UnoccupiedCool")
 			End Get
@@ -748,7 +748,7 @@ Namespace Configuration.ShortStack.ViewModel
 
 		<Category("LonWorks Properties")> _
 		<DisplayName("Occupied heat")> _
-		Public ReadOnly Property OccupiedHeat() As PropertyWithUnits(Of Integer)
+		Public ReadOnly Property OccupiedHeat() As PropertyWithUnits(Of Double)
 			Get
 				Return Me.Properties("OccupiedHeat")
 			End Get
@@ -756,7 +756,7 @@ Namespace Configuration.ShortStack.ViewModel
 
 		<Category("LonWorks Properties")> _
 		<DisplayName("Standby heat")> _
-		Public ReadOnly Property StandbyHeat() As PropertyWithUnits(Of Integer)
+		Public ReadOnly Property StandbyHeat() As PropertyWithUnits(Of Double)
 			Get
 				Return Me.Properties("StandbyHeat")
 			End Get
@@ -764,7 +764,7 @@ Namespace Configuration.ShortStack.ViewModel
 
 		<Category("LonWorks Properties")> _
 		<DisplayName("Unoccupied heat")> _
-		Public ReadOnly Property UnoccupiedHeat() As PropertyWithUnits(Of Integer)
+		Public ReadOnly Property UnoccupiedHeat() As PropertyWithUnits(Of Double)
 			Get
 				Return Me.Properties("UnoccupiedHeat")
 			End Get
@@ -785,12 +785,12 @@ Namespace Configuration.ShortStack.ViewModel
 			' fixed into the view properties here, so a change to them needs a full reinitialize.
 			Dim r As New RangeAttribute(a.OccupiedCool.CustomLimits.MinimumBase, a.OccupiedCool.CustomLimits.MaximumBase)
 			Dim u As EngineeringUnits = CType(a.OccupiedCool, IPropertyWithUnits).Units.Id
-			Me.AddViewModelPropertyWithReference(a.OccupiedCool, New PropertyWithUnits(Of Integer)(Me, "OccupiedCool", u), New Attribute() {r})
-			Me.AddViewModelPropertyWithReference(a.StandbyCool, New PropertyWithUnits(Of Integer)(Me, "StandbyCool", u), New Attribute() {r})
-			Me.AddViewModelPropertyWithReference(a.UnoccupiedCool, New PropertyWithUnits(Of Integer)(Me, "UnoccupiedCool", u), New Attribute() {r})
-			Me.AddViewModelPropertyWithReference(a.OccupiedHeat, New PropertyWithUnits(Of Integer)(Me, "OccupiedHeat", u), New Attribute() {r})
-			Me.AddViewModelPropertyWithReference(a.StandbyHeat, New PropertyWithUnits(Of Integer)(Me, "StandbyHeat", u), New Attribute() {r})
-			Me.AddViewModelPropertyWithReference(a.UnoccupiedHeat, New PropertyWithUnits(Of Integer)(Me, "UnoccupiedHeat", u), New Attribute() {r})
+			Me.AddViewModelPropertyWithReference(a.OccupiedCool, New PropertyWithUnits(Of Double)(Me, "OccupiedCool", u), New Attribute() {r})
+			Me.AddViewModelPropertyWithReference(a.StandbyCool, New PropertyWithUnits(Of Double)(Me, "StandbyCool", u), New Attribute() {r})
+			Me.AddViewModelPropertyWithReference(a.UnoccupiedCool, New PropertyWithUnits(Of Double)(Me, "UnoccupiedCool", u), New Attribute() {r})
+			Me.AddViewModelPropertyWithReference(a.OccupiedHeat, New PropertyWithUnits(Of Double)(Me, "OccupiedHeat", u), New Attribute() {r})
+			Me.AddViewModelPropertyWithReference(a.StandbyHeat, New PropertyWithUnits(Of Double)(Me, "StandbyHeat", u), New Attribute() {r})
+			Me.AddViewModelPropertyWithReference(a.UnoccupiedHeat, New PropertyWithUnits(Of Double)(Me, "UnoccupiedHeat", u), New Attribute() {r})
 
 			' Units are frozen so the view cannot switch away from the model's unit. A model unit
 			' change is handled by reinitializing instead.
