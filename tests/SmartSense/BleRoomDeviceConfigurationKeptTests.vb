@@ -10,7 +10,7 @@ Public Class BleRoomDeviceConfigurationKeptTests
     <Fact>
     Public Sub TheIP2ControllerKeepsTheModulesConfiguration()
         Using files As New TempFolder(), session = EmulatorGfxSession.OnIP2StandIn(files, "*.IP2.dll")
-            Drop(session)
+            DropOnIP2(session)
             Assert.True(session.App.CompileProject(True, True, True)) ' Build And Send
             Using client = session.Client()
                 Assert.Equal("1", Newtonsoft.Json.Linq.JObject.Parse(client.DownloadString(session.Url & "/v2/services/gfx/smartsense-module/1")).Value(Of String)("configuration"))
@@ -21,7 +21,7 @@ Public Class BleRoomDeviceConfigurationKeptTests
     <Fact>
     Public Sub ADeviceDeletedInTheTreeIsDeletedFromTheIP2Controller()
         Using files As New TempFolder(), session = EmulatorGfxSession.OnIP2StandIn(files, "*.IP2.dll")
-            Dim device = CType(CType(Drop(session), ILimitedResource).IndexProperty.Resource, SmartSenseModuleResource)
+            Dim device = CType(CType(DropOnIP2(session), ILimitedResource).IndexProperty.Resource, SmartSenseModuleResource)
             Assert.True(session.App.CompileProject(True, True, True)) ' Build And Send
             For Each shape In session.App.ProjectManager.Project.Documents.OfType(Of DrawingDocument)().First().Shapes.OfType(Of Block)().ToList()
                 shape.Remove() ' the blocks deleted first
@@ -34,15 +34,8 @@ Public Class BleRoomDeviceConfigurationKeptTests
         End Using
     End Sub
 
-    ''' <summary>A BLE Room Device dropped on the sheet (a copy of the toolbox's block), its SpaceTemp linked to an analog value.</summary>
-    Private Shared Function Drop(session As EmulatorGfxSession) As Block
-        Dim sheet = session.App.ProjectManager.Project.Documents.OfType(Of DrawingDocument)().First()
-        Dim roomDevice = CType(New IP2SmartSenseModule().Clone(), Block)
-        Dim value As New IP2.IP2BacnetAnalogValue()
-        sheet.Shapes.Add(roomDevice)
-        sheet.Shapes.Add(value)
-        Block.CreateLink(roomDevice.OutputPorts("SpaceTemp"), value.InputPorts("Input"))
-        Return roomDevice
+    Private Shared Function DropOnIP2(session As EmulatorGfxSession) As Block
+        Return BleRoomDeviceConfigurationTests.DropRoomDevice(session, New IP2SmartSenseModule(), New IP2.IP2BacnetAnalogValue())
     End Function
 
 End Class

@@ -63,11 +63,11 @@ Public Class BleRoomDeviceConfigurationTests
         Return ModuleOf(roomDevice).GetConfigurationResource()
     End Function
 
-    ''' <summary>A room device dropped on the sheet (the drop copies the toolbox's block), linked to an analog value of its space temperature.</summary>
-    Private Shared Function DropRoomDevice(session As EmulatorGfxSession) As SmartSenseModule
+    ''' <summary>A room device dropped on the sheet (the drop copies the toolbox's block: IP's, or the one given), linked to an analog value (IP's, or the one given) of its space temperature.</summary>
+    Friend Shared Function DropRoomDevice(session As EmulatorGfxSession, Optional toolboxBlock As SmartSenseModule = Nothing, Optional value As Block = Nothing) As SmartSenseModule
         Dim sheet = session.App.ProjectManager.Project.Documents.OfType(Of DrawingDocument)().First()
-        Dim roomDevice = CType(New SmartSenseModule().Clone(), SmartSenseModule)
-        Dim value As New IP.BacnetIPAnalogValue()
+        Dim roomDevice = CType(If(toolboxBlock, New SmartSenseModule()).Clone(), SmartSenseModule)
+        value = If(value, New IP.BacnetIPAnalogValue())
         sheet.Shapes.Add(roomDevice)
         sheet.Shapes.Add(value)
         Block.CreateLink(roomDevice.OutputPorts("SpaceTemp"), value.InputPorts("Input"))

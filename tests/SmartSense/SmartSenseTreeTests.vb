@@ -43,11 +43,8 @@ Public Class SmartSenseTreeTests
     Public Sub ADeletedBleRoomDeviceLeavesNoInputAndIP2BuildsAndSends()
         Using files As New TempFolder(), session = EmulatorGfxSession.OnIP2StandIn(files, "*.IP2.dll")
             Dim project = session.App.ProjectManager.Project
-            Dim roomDevice = CType(New IP2SmartSenseModule().Clone(), Block) ' as the drop copies the toolbox's block
             Dim value As New IP2.IP2BacnetAnalogValue()
-            project.Documents.OfType(Of DrawingDocument)().First().Shapes.Add(roomDevice)
-            project.Documents.OfType(Of DrawingDocument)().First().Shapes.Add(value)
-            Block.CreateLink(roomDevice.OutputPorts("SpaceTemp"), value.InputPorts("Input"))
+            Dim roomDevice = BleRoomDeviceConfigurationTests.DropRoomDevice(session, New IP2SmartSenseModule(), value)
             Dim device = CType(CType(roomDevice, ILimitedResource).IndexProperty.Resource, SmartSenseModuleResource)
             Dim inputs = device.GetInputResources()
             Assert.True(session.App.CompileProject(True, True, True)) ' Build And Send
