@@ -158,6 +158,7 @@ Public Class BcpStandInServer
             If lonService = Lon.FieldBusServiceCode.ReadNetworkVariable Then Return AnswerLonReadNv(Decode(Of Lon.ReadNetworkVariableRequest)(lonMembers))
             If lonService = Lon.FieldBusServiceCode.WriteNetworkVariable Then Return AnswerLonWriteNv(Decode(Of Lon.WriteNetworkVariableRequest)(lonMembers))
             If lonService = Lon.FieldBusServiceCode.SendExplicitMessage Then Return AnswerLonExplicitMessage(Decode(Of Lon.SendExplicitMessageRequest)(lonMembers))
+            If lonService = Lon.FieldBusServiceCode.ChangeNetworkVariableType Then Return AnswerLonChangeNvType(Decode(Of Lon.ChangeNetworkVariableTypeRequest)(lonMembers))
         End If
 
         Dim response As Object
@@ -333,6 +334,20 @@ Public Class BcpStandInServer
         Return LonAnswer(PduType.Response, service, New Lon.WriteNetworkVariableSuccessResponse With {
             .NetworkInterfaceName = request.NetworkInterfaceName, .DeviceHandle = request.DeviceHandle, .DeviceSubnetId = request.DeviceSubnetId, .DeviceNodeId = request.DeviceNodeId,
             .ValueResponseCode = nvs.Select(Function(nv) Lon.FieldBusResponseCode.OK).ToArray()})
+    End Function
+
+    ''' <summary>A type change of LON network variables: each NV takes the new type (typeIndex, scope, typeProgramId) at once.</summary>
+    Private Function AnswerLonChangeNvType(request As Lon.ChangeNetworkVariableTypeRequest) As Byte()
+        Dim service As Integer = Lon.FieldBusServiceCode.ChangeNetworkVariableType
+        Dim nvs As List(Of XElement) = FindLonNvs(request, request.NetworkVariableIndex)
+        If nvs Is Nothing Then Return LonFailed(service)
+        For i As Integer = 0 To nvs.Count - 1
+            nvs(i).SetAttributeValue("typeIndex", request.TypeIndex(i))
+            nvs(i).SetAttributeValue("scope", request.TypeScope(i))
+            nvs(i).SetAttributeValue("typeProgramId", request.ProgramId(i))
+        Next
+        Return LonAnswer(PduType.Response, service, New Lon.ChangeNetworkVariableTypeSuccessResponse With {
+            .NetworkInterfaceName = request.NetworkInterfaceName, .DeviceHandle = request.DeviceHandle, .DeviceSubnetId = request.DeviceSubnetId, .DeviceNodeId = request.DeviceNodeId})
     End Function
 
     ''' <summary>The station's LON device of a field bus request's handle, or Nothing where the handle names no device.</summary>

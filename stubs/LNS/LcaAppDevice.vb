@@ -259,6 +259,9 @@ Namespace Echelon.LNS.Interop
                 ReDim Preserve Me.Value(Length - 1)
                 DefaultFormat = "#" & value.ProgramId.Replace(":", "") & "[" & value.Scope & "]." & value.TypeName
                 m_Format = Nothing
+                ' Its type configuration property (SCPTnvType, 254) takes the program ID, scope and index.
+                Dim typeCp As LcaConfigProperty = ConfigProperties.Cast(Of LcaConfigProperty)().FirstOrDefault(Function(cp) cp.TypeIndex = 254)
+                If typeCp IsNot Nothing Then typeCp.Value = Enumerable.Range(0, 8).Select(Function(i) Convert.ToByte(value.ProgramId.Replace(":", "").Substring(i * 2, 2), 16)).Concat({CByte(value.Scope), CByte(value.Index >> 8), CByte(value.Index And &HFF)}).Concat(typeCp.Value.Skip(11)).ToArray()
             End Set
         End Property
 

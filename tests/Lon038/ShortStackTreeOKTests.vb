@@ -13,16 +13,18 @@ Public Class ShortStackTreeOKTests
 
     <Fact>
     Public Sub TheResourceTreeOKChangesTheHardwareInputsTypesAfterUpload()
-        GfxLonBuildTests.WithGfxOn("Controller2", Nothing,
-            Sub(app, main, dialogs)
-                ShortStackConstantsTests.ConfigureAndOK(app)
-                Assert.Empty(ShortStackConstantsTests.Synchronize(app, SynchronizationDirection.UploadFromDevice))
-                ShortStackConstantsTests.ConfigureAndOK(app) ' threw "The type of 'nvoHwInput_1' cannot be changed."
-                Dim input = app.ProjectManager.Project.ResourceManager.GetResources(Of ShortStackHardwareInputResource)(True).First()
-                Dim nv = CType(input, INetworkVariableChangeableType).GetNetworkVariables()(0)
-                nv.RefreshType()
-                Assert.Equal(input.Type, nv.Type)
-            End Sub)
+        GfxLonBuildTests.WithGfxOn("Controller2", Nothing, AddressOf UploadThenOKChangesTheHardwareInputsTypes)
+    End Sub
+
+    ''' <summary>The resource tree's OK, Synchronize › Upload from device, OK again: the first hardware input's NV has the input's type on the device.</summary>
+    Friend Shared Sub UploadThenOKChangesTheHardwareInputsTypes(app As Braretix.Gpl.UI.GplApplication, main As Braretix.Gpl.UI.Forms.Main, dialogs As List(Of String))
+        ShortStackConstantsTests.ConfigureAndOK(app)
+        Assert.Empty(ShortStackConstantsTests.Synchronize(app, SynchronizationDirection.UploadFromDevice))
+        ShortStackConstantsTests.ConfigureAndOK(app) ' threw "The type of 'nvoHwInput_1' cannot be changed."
+        Dim input = app.ProjectManager.Project.ResourceManager.GetResources(Of ShortStackHardwareInputResource)(True).First()
+        Dim nv = CType(input, INetworkVariableChangeableType).GetNetworkVariables()(0)
+        nv.RefreshType()
+        Assert.Equal(input.Type, nv.Type)
     End Sub
 
     <Fact>
