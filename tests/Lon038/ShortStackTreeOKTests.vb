@@ -6,7 +6,7 @@ Imports Braretix.Gpl.Model.Shapes.Blocks.ShortStack
 Imports Braretix.Gpl.UI.UIPlatforms.Common.Configuration.ObjectTree
 
 ''' <summary>
-''' The ShortStack controller's resource tree: after Synchronize › Upload from device its OK gives each hardware input's
+''' The ShortStack controller's resource tree: after Synchronize › Upload from device (over LNS and LonWorks AX) its OK gives each hardware input's
 ''' network variable (changeable-type on the device) the input's type; a setpoint constant's setpoints keep their decimals.
 ''' </summary>
 Public Class ShortStackTreeOKTests
@@ -16,8 +16,13 @@ Public Class ShortStackTreeOKTests
         GfxLonBuildTests.WithGfxOn("Controller2", Nothing, AddressOf UploadThenOKChangesTheHardwareInputsTypes)
     End Sub
 
+    <Fact>
+    Public Sub TheResourceTreeOKChangesTheHardwareInputsTypesAfterUploadOverLonWorksAX()
+        GfxLonBuildTests.WithGfxOnLonWorksAX(AddressOf UploadThenOKChangesTheHardwareInputsTypes)
+    End Sub
+
     ''' <summary>The resource tree's OK, Synchronize › Upload from device, OK again: the first hardware input's NV has the input's type on the device.</summary>
-    Friend Shared Sub UploadThenOKChangesTheHardwareInputsTypes(app As Braretix.Gpl.UI.GplApplication, main As Braretix.Gpl.UI.Forms.Main, dialogs As List(Of String))
+    Private Shared Sub UploadThenOKChangesTheHardwareInputsTypes(app As Braretix.Gpl.UI.GplApplication, main As Braretix.Gpl.UI.Forms.Main, dialogs As List(Of String))
         ShortStackConstantsTests.ConfigureAndOK(app)
         Assert.Empty(ShortStackConstantsTests.Synchronize(app, SynchronizationDirection.UploadFromDevice))
         ShortStackConstantsTests.ConfigureAndOK(app) ' threw "The type of 'nvoHwInput_1' cannot be changed."

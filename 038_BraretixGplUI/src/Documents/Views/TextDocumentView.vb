@@ -47,7 +47,9 @@ Namespace Documents.Views
             Try
                 ' Mono's RichTextBox reads the closing \par its Rtf writes after the last line as one more line (RichEdit
                 ' takes it as the text's end), so without it the text keeps its lines over save and reopen.
-                rtbText.Rtf = If(Type.GetType("Mono.Runtime") Is Nothing, CType(m_DocumentController.Document, Model.TextDocument).Text, System.Text.RegularExpressions.Regex.Replace(CType(m_DocumentController.Document, Model.TextDocument).Text, "\\par(\s*\}\s*)$", "$1"))
+                Dim rtf As String = CType(m_DocumentController.Document, Model.TextDocument).Text
+                If Type.GetType("Mono.Runtime") IsNot Nothing Then rtf = System.Text.RegularExpressions.Regex.Replace(rtf, "\\par(\s*\}\s*)$", "$1")
+                rtbText.Rtf = rtf
 
             Catch ex As Exception
                 ' Setting Rtf throws when the stored text is not valid RTF; it is then shown as
