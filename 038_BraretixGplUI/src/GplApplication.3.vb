@@ -275,6 +275,13 @@ Partial Public Class GplApplication
       RemoveHandler m_ObjectServer.GetService(Of IConnectionService).ConnectionStateChanged, AddressOf OnObjectServerConnectionStateChanged
     End If
 
+    ' The replaced server is closed as StopApplication closes the current one, so that it no longer reports
+    ' through the form. The LNS server is one instance: connecting to it again keeps it open.
+    If m_ObjectServer IsNot Nothing AndAlso m_ObjectServer IsNot GplApplicationRuntimeManager.Instance.PluginStarter.ConnectionContext.Server Then
+      If TypeOf m_ObjectServer Is IEventSynchronizable Then CType(m_ObjectServer, IEventSynchronizable).Synchronizer = Nothing
+      m_ObjectServer.CloseConnection()
+    End If
+
     m_ObjectServer = GplApplicationRuntimeManager.Instance.PluginStarter.ConnectionContext.Server
 
     If m_ObjectServer IsNot Nothing AndAlso m_ObjectServer.GetService(Of IConnectionService)() IsNot Nothing Then
