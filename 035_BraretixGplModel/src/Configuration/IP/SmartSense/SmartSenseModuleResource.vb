@@ -141,7 +141,7 @@ Namespace Configuration.IP.SmartSense
             If (relationWithConfiguration IsNot Nothing) Then
                 Me.ResourceManager.InsertRelationBefore(Me, commonResource, ResourceRelationshipType.Normal, relationWithConfiguration)
             Else
-                Me.ResourceManager.AddRelation(Me, commonResource, ResourceRelationshipType.Normal)
+                Me.ResourceManager.AddRelation(Me, commonResource, ResourceRelationshipType.None)
             End If
 
             ' In presharp mode on load of an empty project, the 'MacAddress' property has a default value 
@@ -1055,7 +1055,7 @@ Namespace Configuration.IP.SmartSense
 
             Dim config As SmartSenseConfigurationResource = GetConfigurationResource(index)
             If (config IsNot Nothing) Then
-                Me.ResourceManager.AddRelation(Me, config, ResourceRelationshipType.Normal)
+                Me.ResourceManager.AddRelation(Me, config, ResourceRelationshipType.None)
             End If
         End Sub
         Private Sub RemoveConfigurationResourceRelation(ByVal index As Integer)
