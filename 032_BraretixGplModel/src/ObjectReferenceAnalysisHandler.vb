@@ -81,8 +81,8 @@ Public MustInherit Class ObjectReferenceAnalysisHandler
 
     ''' <summary>
     ''' Returns the resource plus everything reachable through relations in either direction.
-    ''' Registered ownership relations are not followed, and association relations are followed
-    ''' only when associationIncluded is True.
+    ''' Registered ownership relations and relations of no type are not followed, and association
+    ''' relations are followed only when associationIncluded is True.
     ''' </summary>
     Protected Function GetResourcesOnRelationship(resource As ResourceUsageInfo, Optional associationIncluded As Boolean = False) As List(Of ResourceUsageInfo)
         Dim resultat As List(Of ResourceUsageInfo) = New List(Of ResourceUsageInfo)()
@@ -98,6 +98,7 @@ Public MustInherit Class ObjectReferenceAnalysisHandler
         End If
 
         For Each relation As ResourceRelationship In resource.GetAllRelations()
+            If relation.Type = ResourceRelationshipType.None Then Continue For
             ' One end of each relation is the current resource, already in items, so only the
             ' other end is followed.
             If (Not ManageableRelationHelper.IsManageableOwnershipRelation(relation)) Then
@@ -141,7 +142,7 @@ Public MustInherit Class ObjectReferenceAnalysisHandler
 
     ''' <summary>
     ''' Only relations with resource as the source are followed, so parents are never collected.
-    ''' Association and registered ownership relations stop the walk.
+    ''' Association relations, relations of no type and registered ownership relations stop the walk.
     ''' </summary>
     Protected Sub FillAllChildrenResources(resource As ResourceUsageInfo, items As List(Of ResourceUsageInfo))
         If (Not items.Contains(resource)) Then
@@ -151,6 +152,7 @@ Public MustInherit Class ObjectReferenceAnalysisHandler
         For Each relation As ResourceRelationship In resources
             If (Not ManageableRelationHelper.IsManageableOwnershipRelation(relation)) AndAlso
                (relation.Type <> ResourceRelationshipType.AssociationRelation) AndAlso
+               (relation.Type <> ResourceRelationshipType.None) AndAlso
                (Not items.Contains(relation.ToResource)) Then
                 Me.FillAllChildrenResources(relation.ToResource, items)
             End If
