@@ -1668,8 +1668,10 @@ Namespace Configuration.ShortStack
         Private Sub AssignCovIncrementFormat()
             If Me.Format IsNot Nothing Then
                 ' A US temperature increment is a difference, so the difference variant of the
-                ' type is used rather than an absolute temperature format.
-                If Me.Format.TypeName.ToLower.StartsWith("snvt_temp") AndAlso Me.Format.ConversionInfo.MeasurementSystem = MeasurementSystem.US Then
+                ' type is used rather than an absolute temperature format. The format's name tells its
+                ' units, as its conversion does, also while the project opens (before the catalog that
+                ' holds the conversions is loaded).
+                If Me.Format.TypeName.ToLower.StartsWith("snvt_temp") AndAlso Me.Format.FormatName.ToLower.Contains("#us") Then
                     Me.CovIncrement.Format = New TypeFormatInfo(Me.Format.TypeName & "#US_diff")
                 Else
                     Me.CovIncrement.Format = Me.Format.Clone()

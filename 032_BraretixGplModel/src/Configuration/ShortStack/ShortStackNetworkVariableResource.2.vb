@@ -408,8 +408,10 @@ Namespace Configuration.ShortStack
       If Format IsNot Nothing Then
         ' The type name is matched without regard to case. An increment is a temperature
         ' difference, so in US units it needs the differential format, not an absolute Fahrenheit
-        ' one. A 1 °C step is a 1.8 °F difference, not 33.8 °F.
-        If Format.TypeName.ToLower.StartsWith("snvt_temp") AndAlso Format.ConversionInfo.MeasurementSystem = Network.Data.MeasurementSystem.US Then
+        ' one. A 1 °C step is a 1.8 °F difference, not 33.8 °F. The format's name tells its units
+        ' (a "#US" format), as its conversion does: a loaded output is set up while the project
+        ' opens, before the catalog that holds the conversions is loaded.
+        If Format.TypeName.ToLower.StartsWith("snvt_temp") AndAlso Format.FormatName.ToLower.Contains("#us") Then
           'If the format starts by "snvt_temp", it means that it is a temperature format.
           ' If the measurement system is "US", that means that we must use the "us_diff"
           'format message. 

@@ -1,0 +1,43 @@
+Imports System.Windows.Forms
+Imports Braretix.Gpl.Model.Configuration.ShortStack
+Imports Braretix.Gpl.Model.Shapes.Blocks.ShortStack
+Imports Braretix.Network.Data.Lon
+Imports Braretix.Network.Data.Lon.Drf
+
+''' <summary>
+''' The ShortStack controller (Controller2) over LonWorks AX: a project saved to the device and opened again when GFX connects
+''' keeps its network variable outputs' COV increment, which the resource tree's OK writes (SCPTsndDelta).
+''' </summary>
+Public Class ShortStackReopenedProjectTests
+
+    <Fact>
+    Public Sub AReopenedProjectsOutputTakesAndWritesItsCovIncrement()
+        GfxLonBuildTests.WithGfxOnLonWorksAX(
+            Sub(app, main, dialogs)
+                Dim sheet = app.ProjectManager.Project.Documents.OfType(Of Braretix.Gpl.Model.DrawingDocument)().First()
+                sheet.Shapes.Add(New ShortStackNetworkVariableOutput())
+                Application.DoEvents()
+                Assert.True(app.SaveProject())
+                ' GFX started again and connecting to the device: its saved project is opened while the start's XML catalog
+                ' (Config\Catalog, no formats) is the DRF catalog; the LON start turns to the global catalog after it.
+                Dim source = DrfManager.CatalogSource, folder = DrfManager.XmlDrfDirectory
+                Try
+                    DrfManager.XmlDrfDirectory = ProgramRun.Beside(Path.Combine("Config", "Catalog"))
+                    DrfManager.CatalogSource = DrfCatalogSourceType.XmlOnly
+                    app.ConnectToDevice(app.DevicePlatform.Device, True, True, True)
+                    Application.DoEvents()
+                Finally
+                    DrfManager.XmlDrfDirectory = folder
+                    DrfManager.CatalogSource = source
+                End Try
+                Dim nvo = app.ProjectManager.Project.ResourceManager.GetResources(Of ShortStackNetworkVariableOutputResource)().Single()
+                nvo.CovIncrement.Value = 0.5
+                ShortStackConstantsTests.ConfigureAndOK(app)
+                Dim cp = CType(app.DevicePlatform.Device.GetService(Of ILonService)().GetObjectFromQuery("LonMarkObjects:ProgrammaticName=Program/NetworkVariables:ProgrammaticName=nvoFP01/ConfigurationProperties:ProgrammaticName=SCPTsndDelta", False), IConfigurationProperty)
+                cp.Refresh(True)
+                Assert.Equal(New Byte() {0, &H32}, CType(cp, ILonDataObject).RawValue)
+                Assert.Empty(dialogs)
+            End Sub)
+    End Sub
+
+End Class
