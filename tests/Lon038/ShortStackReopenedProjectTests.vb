@@ -1,4 +1,5 @@
 Imports System.Windows.Forms
+Imports Braretix.Gpl.Model.Configuration
 Imports Braretix.Gpl.Model.Configuration.ShortStack
 Imports Braretix.Gpl.Model.Shapes.Blocks.ShortStack
 Imports Braretix.Network.Data.Lon
@@ -6,7 +7,8 @@ Imports Braretix.Network.Data.Lon.Drf
 
 ''' <summary>
 ''' The ShortStack controller (Controller2) over LonWorks AX: a project saved to the device and opened again when GFX connects
-''' keeps its network variable outputs' COV increment, which the resource tree's OK writes (SCPTsndDelta).
+''' keeps its network variable outputs' COV increment, which the resource tree's OK writes (SCPTsndDelta); its hardware inputs and
+''' outputs are configured.
 ''' </summary>
 Public Class ShortStackReopenedProjectTests
 
@@ -36,6 +38,32 @@ Public Class ShortStackReopenedProjectTests
                 Dim cp = CType(app.DevicePlatform.Device.GetService(Of ILonService)().GetObjectFromQuery("LonMarkObjects:ProgrammaticName=Program/NetworkVariables:ProgrammaticName=nvoFP01/ConfigurationProperties:ProgrammaticName=SCPTsndDelta", False), IConfigurationProperty)
                 cp.Refresh(True)
                 Assert.Equal(New Byte() {0, &H32}, CType(cp, ILonDataObject).RawValue)
+                Assert.Empty(dialogs)
+            End Sub)
+    End Sub
+
+    ''' <summary>
+    ''' A hardware input set to another interpretation and signal type and a hardware output to another signal type (which the
+    ''' controller's inputs and outputs offer) are written by the resource tree's OK and come back by Synchronize › Upload.
+    ''' </summary>
+    <Fact>
+    Public Sub AHardwareInputAndOutputAreWrittenByOKAndComeBackByUpload()
+        GfxLonBuildTests.WithGfxOnLonWorksAX(
+            Sub(app, main, dialogs)
+                ShortStackConstantsTests.ConfigureAndOK(app) ' the resource tree holds the controller's hardware inputs and outputs
+                Dim input = app.ProjectManager.Project.ResourceManager.GetResources(Of ShortStackHardwareInputResource)(True).First()
+                Dim output = app.ProjectManager.Project.ResourceManager.GetResources(Of ShortStackHardwareOutputResource)(True).First()
+                input.SignalInterpretation.Value = InputSignalInterpretation.Linear
+                input.SignalType.Value = InputSignalType.Voltage0To10Volts
+                output.SignalType.Value = OutputSignalType.Analog0To10Volts
+                ShortStackConstantsTests.ConfigureAndOK(app)
+                input.SignalInterpretation.Value = InputSignalInterpretation.Disconnected
+                input.SignalType.Value = InputSignalType.Resistance
+                output.SignalType.Value = OutputSignalType.Unassigned
+                Assert.Empty(ShortStackConstantsTests.Synchronize(app, SynchronizationDirection.UploadFromDevice))
+                Assert.Equal(InputSignalInterpretation.Linear, input.SignalInterpretation.Value)
+                Assert.Equal(InputSignalType.Voltage0To10Volts, input.SignalType.Value)
+                Assert.Equal(OutputSignalType.Analog0To10Volts, output.SignalType.Value)
                 Assert.Empty(dialogs)
             End Sub)
     End Sub

@@ -321,7 +321,7 @@ Namespace Configuration.ShortStack
         End Sub
 
         Protected Overrides Sub InitializeProperties()
-            Properties.Add(New EnumerationProperty(Of OutputSignalType)(Me, "SignalType", OutputSignalType.Unassigned))
+            Properties.Add(New EnumerationProperty(Of OutputSignalType)(Me, "SignalType", 1))
             Properties.Add(New ScalarWithUnitsProperty(Me, "Minimum", ScalarPropertyType.Real32Bits))
             Properties.Add(New ScalarWithUnitsProperty(Me, "Maximum", ScalarPropertyType.Real32Bits))
             Properties.Add(New ScalarWithUnitsProperty(Me, "WarmUpTime", ScalarPropertyType.UnsignedInteger16Bits, UnitsManager.GetUnit(EngineeringUnits.SECOND)))

@@ -761,10 +761,19 @@ Namespace Configuration.ShortStack
 			Dim cp As ILonDataObject
 
 			Dim configurationPropertyBindings As List(Of ConfigurationPropertyBindingInfo) = New List(Of ConfigurationPropertyBindingInfo)
+			Dim memoryMap = DirectCast(DirectCast(Platform, ShortStackPlatform).DeviceTemplate.GetComponent(GetType(MemoryMapComponent)), MemoryMapComponent)
 
 			For Each usedResource In manager.ResourceManager.UsedResources
 				Dim resource As ShortStackResource = TryCast(usedResource, ShortStackResource)
 				If resource IsNot Nothing Then
+					' A resource whose memory map entry the download writes (sync) takes its configuration back from there, unsaved as the CPs below
+					Dim info = resource.GetType().GetCustomAttributes(GetType(Common.ResourceConfigurationInfoAttribute), True).OfType(Of Common.ResourceConfigurationInfoAttribute)().FirstOrDefault()
+					Dim entry = If(info Is Nothing, Nothing, memoryMap.GetEntry(info.ComponentName))
+					If entry IsNot Nothing AndAlso entry.IncludeInSynchronization Then
+						resource.BeginUpdate()
+						resource.AssignConfigurationData(New BinaryResourceConfigurationData(manager.Platform.Device.GetService(Of ILonService)().ReadFtpFile(entry.FileId, entry.FileOffset + entry.ElementLength * resource.Index + entry.OffsetBefore, entry.ElementLength - entry.OffsetBefore)), False)
+						resource.EndUpdate()
+					End If
 					For Each cpBinding As ConfigurationPropertyBindingInfo In resource.ConfigurationPropertyBindings
 						If resource.IsConfigurationPropertyBindingValid(cpBinding) Then
 							configurationPropertyBindings.Add(cpBinding)
