@@ -78,7 +78,7 @@ End Module
 
 ''' <summary>The Scheduler (011) as its program starts it, on the BCP stand-in (stubs/BcpServer).</summary>
 Public Module SchedulerWindow
-    ''' <summary>Runs the test with the stand-in's port and the shown main window; the application is closed and the stand-in stopped after.</summary>
+    ''' <summary>Runs the test with the stand-in's port and the shown main window, the LON device templates it discovers held (HeldWrites); the application is closed and the stand-in stopped after.</summary>
     Public Sub RunSchedulerOnBcpStandIn(test As Action(Of Integer, Braretix.Scheduler.Main), Optional stationFile As String = Nothing)
         Dim port As Integer
         Dim standIn = StartBcpStandIn(port, stationFile)
@@ -87,7 +87,7 @@ Public Module SchedulerWindow
             Using form As New Braretix.Scheduler.Main()
                 form.Show()
                 Windows.Forms.Application.DoEvents()
-                test(port, form)
+                WithDiscoveredTemplatesHeld(Sub() test(port, form))
             End Using
         Finally
             Braretix.Scheduler.SchedulerApplication.Instance?.Dispose()
@@ -110,5 +110,43 @@ Public Module SchedulerWindow
                     test(app, controller)
                 End Using
             End Sub)
+    End Sub
+End Module
+
+''' <summary>What the program's parts write outside a test's own folders, held: written into a folder of the test's own, or put back after.</summary>
+Public Module HeldWrites
+    ''' <summary>
+    ''' Runs the action with the LON device templates a LonWorks AX connection discovers (028 saves them beside the program, in
+    ''' Templates\Lon\Discovered, where GFX's LON start registers them from) saved into a temporary folder, removed after.
+    ''' </summary>
+    Public Sub WithDiscoveredTemplatesHeld(action As Action)
+        Dim folder = GetType(Braretix.Network.Data.Lon.LonXmlDeviceTemplateManager).GetField("_NewTemplatesFolderName", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static)
+        Dim before = CStr(folder.GetValue(Nothing))
+        Using discovered As New TempFolder()
+            Braretix.Network.Data.Lon.LonXmlDeviceTemplateManager.SetFolderForNewTemplateFiles(discovered.Path)
+            Try
+                action()
+            Finally
+                Braretix.Network.Data.Lon.LonXmlDeviceTemplateManager.SetFolderForNewTemplateFiles(before)
+            End Try
+        End Using
+    End Sub
+
+    ''' <summary>
+    ''' Runs the action and puts GFX's trend log settings back as they were: its trend log windows keep them for the machine, in
+    ''' TrendLogMonitorConfig.xml under CommonApplicationData\company\product (Mono: /usr/share/Generic Vendor/GPL Designer).
+    ''' </summary>
+    Public Sub WithTrendLogSettingsHeld(action As Action)
+        Dim settings = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), Braretix.Gpl.Info.Odm.OdmInfo.CompanyName, Braretix.Gpl.Info.Odm.OdmInfo.ProductName, "TrendLogMonitorConfig.xml")
+        Dim before As Byte() = If(File.Exists(settings), File.ReadAllBytes(settings), Nothing)
+        Try
+            action()
+        Finally
+            If before IsNot Nothing Then
+                File.WriteAllBytes(settings, before)
+            ElseIf File.Exists(settings) Then
+                File.Delete(settings)
+            End If
+        End Try
     End Sub
 End Module

@@ -72,8 +72,10 @@ Public Class LonConnectionTests
     ''' the version of the program (as GFX's exe is in GFX): an empty program is run in the domain once, as a start does.
     ''' </summary>
     Private Shared Sub GiveTheDomainAProgram()
-        ' GFX's Config files stay those beside the tests (the model takes their folder from the program's, the one made here).
+        ' GFX's Config files stay those beside the tests (the model takes their folder from the program's, the one made here),
+        ' the general enumerations' among them.
         Braretix.Gpl.Model.GeneralSettings.ConfigurationFilesBaseDirectory = Path.Combine(ProgramRun.Beside(""), "Config")
+        Braretix.Gpl.Model.CustomEnumerations.GeneralEnumerationManager.GeneralEnumerationBaseDirectory = Path.Combine(ProgramRun.Beside(""), "Config")
         If Assembly.GetEntryAssembly() IsNot Nothing Then Return
         Dim folder As New TempFolder() ' kept: the domain holds the program
         Dim builder = AppDomain.CurrentDomain.DefineDynamicAssembly(New AssemblyName("Program"), AssemblyBuilderAccess.Save, folder.Path)

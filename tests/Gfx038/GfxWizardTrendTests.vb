@@ -208,9 +208,13 @@ Public Class GfxWizardTrendTests
 
     ''' <summary>
     ''' GFX's main window with a new project, connected (as in tests/Devices/BacnetAXConnectionTests) to the BCP stand-in's
-    ''' Controller1, so that the window has its BACnet device platform.
+    ''' Controller1, so that the window has its BACnet device platform; the trend log settings its windows write are held (HeldWrites).
     ''' </summary>
     Private Shared Sub WithController1(action As Action(Of Form, GplApplication))
+        WithTrendLogSettingsHeld(Sub() OnController1(action))
+    End Sub
+
+    Private Shared Sub OnController1(action As Action(Of Form, GplApplication))
         Dim port As Integer
         Dim standIn = StartBcpStandIn(port)
         Dim runtime = GplApplicationRuntimeManager.Instance

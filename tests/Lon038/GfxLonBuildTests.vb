@@ -99,9 +99,14 @@ Public Class GfxLonBuildTests
 
     ''' <summary>
     ''' GFX's main window connected to the LNS stand-in's network as the server connection dialog connects it, with the device
-    ''' picked as the device prompt picks it; a window the program opens is closed and its title handed to the action.
+    ''' picked as the device prompt picks it; a window the program opens is closed and its title handed to the action. The trend
+    ''' log settings and the discovered device templates GFX writes are held (HeldWrites).
     ''' </summary>
     Friend Shared Sub WithGfxOn(deviceName As String, connection As Func(Of IDirectConnectionHandler), action As Action(Of GplApplication, Forms.Main, List(Of String)))
+        WithTrendLogSettingsHeld(Sub() WithDiscoveredTemplatesHeld(Sub() GfxOn(deviceName, connection, action)))
+    End Sub
+
+    Private Shared Sub GfxOn(deviceName As String, connection As Func(Of IDirectConnectionHandler), action As Action(Of GplApplication, Forms.Main, List(Of String)))
         ' The LON XML device templates GFX's LON starter registers from the Templates\Lon folder beside the program.
         Braretix.Network.Data.Lon.LonXmlDeviceTemplateManager.RegisterTemplateFolder(Path.Combine(ProgramRun.Beside(""), "Templates", "Lon"))
         ' The LON starter's plug-in info takes the program's version: the domain is given a program as in LonConnectionTests.
@@ -113,6 +118,8 @@ Public Class GfxLonBuildTests
         Dim connected = GetType(ApplicationRuntimeManager).GetField("ObjectServerConnectedEvent", BindingFlags.NonPublic Or BindingFlags.Instance)
         Dim windows = connected.GetValue(runtime)
         Try
+            ' As the program starts: the ODM information (company and product names) first, then OnStartingApplication.
+            GetType(GplApplicationRuntimeManager).GetMethod("SetOdmInformation", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(runtime, Nothing)
             GetType(GplApplicationRuntimeManager).GetMethod("OnStartingApplication", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(runtime, Nothing)
             connected.SetValue(runtime, Nothing)
             Using handler = CType(If(connection, Function() New LnsConnectionHandler())(), Control), main As New Forms.Main(), guard As New Timer() With {.Interval = 3000}
