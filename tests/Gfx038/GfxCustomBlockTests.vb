@@ -8,7 +8,7 @@ Imports Braretix.Gpl.UI
 Public Class GfxCustomBlockTests
 
     <Fact>
-    Public Sub BothInputsOfAddAndTheOutputOfMultiplyAreExportedAndEachDrawnOnce()
+    Public Sub BothInputsOfAddAndTheOutputOfMultiplyAreExportedAndEachDrawnOnceInItsOwnPlace()
         Using main As New Forms.Main()
             main.Show()
             Application.DoEvents()
@@ -21,9 +21,11 @@ Public Class GfxCustomBlockTests
             controller.CreateExportedOutput(CType(multiply.OutputPorts(0), IOutputPort))
             Application.DoEvents()
             Dim view = CType(CType(controller.View, Control).Controls.Find("editor", True).Single(), Braretix.Gpl.Graphics.GraphEdit)
-            Dim drawn = view.Shapes.OfType(Of Braretix.Gpl.Graphics.Shapes.Blocks.SinglePort)().Select(Function(s) s.LogicPort)
+            Dim drawn = view.Shapes.OfType(Of Braretix.Gpl.Graphics.Shapes.Blocks.SinglePort)().ToList()
             Assert.Equal(3, custom.InputPorts.Count + custom.OutputPorts.Count)
-            Assert.Equal(custom.InputPorts.Cast(Of IPort)().Concat(custom.OutputPorts.Cast(Of IPort)()).OrderBy(Function(p) p.Name), drawn.OrderBy(Function(p) p.Name))
+            Assert.Equal(custom.InputPorts.Cast(Of IPort)().Concat(custom.OutputPorts.Cast(Of IPort)()).OrderBy(Function(p) p.Name), drawn.Select(Function(s) s.LogicPort).OrderBy(Function(p) p.Name))
+            Dim bounds = drawn.Select(Function(s) s.GetBounds()).ToList()
+            Assert.All(bounds, Sub(b) Assert.Single(bounds, Function(other) other.IntersectsWith(b))) ' each port in its own place
         End Using
     End Sub
 

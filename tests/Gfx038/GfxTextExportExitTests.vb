@@ -1,9 +1,8 @@
 Imports System.Windows.Forms
 Imports Braretix.Gpl.Model
-Imports Braretix.Gpl.Model.Shapes.Blocks
 Imports Braretix.Gpl.UI
 
-''' <summary>GFX (038): a text document's lines over save and reopen, closing the main window, a custom block's exported inputs.</summary>
+''' <summary>GFX (038): a text document's lines over save and reopen, closing the main window.</summary>
 Public Class GfxTextExportExitTests
 
     <Fact>
@@ -37,23 +36,6 @@ Public Class GfxTextExportExitTests
             RemoveHandler Application.ThreadException, handler
         End Try
         Assert.Empty(errors)
-    End Sub
-
-    <Fact>
-    Public Sub EachExportedInputOfACustomBlockIsDrawnInItsOwnPlace()
-        Using main As New Forms.Main()
-            main.Show()
-            Application.DoEvents()
-            Dim add As Add = Nothing, multiply As Multiply = Nothing
-            Dim controller = GfxCustomBlockTests.OpenCustomBlockOfAddAndMultiply(main, add, multiply)
-            controller.CreateExportedInput(CType(add.InputPorts(0), IInputPort))
-            controller.CreateExportedInput(CType(add.InputPorts(1), IInputPort))
-            Application.DoEvents()
-            Dim view = CType(CType(controller.View, Control).Controls.Find("editor", True).Single(), Braretix.Gpl.Graphics.GraphEdit)
-            Dim drawn = view.Shapes.OfType(Of Braretix.Gpl.Graphics.Shapes.Blocks.SinglePort)().Select(Function(s) s.GetBounds()).ToArray()
-            Assert.Equal(2, drawn.Length)
-            Assert.False(drawn(0).IntersectsWith(drawn(1)))
-        End Using
     End Sub
 
 End Class

@@ -47,7 +47,7 @@ Public Class BleRoomDeviceConfigurationTests
             Assert.Equal(21.0F, setpoint.Value)
             Dim range = setpoint.GetAttribute(Of [Shared].Properties.RangeAttribute)()
             Assert.Equal({12.0, 28.0}, {range.MinimumValue, range.MaximumValue})
-            Assert.ThrowsAny(Of Exception)(Sub() setpoint.Value = 30.0F)
+            Assert.Throws(Of ArgumentOutOfRangeException)(Sub() setpoint.Value = 30.0F) ' the range check's refusal
         End Using
     End Sub
 

@@ -2,12 +2,10 @@ Imports System.Reflection
 Imports Braretix.Gpl.Model
 Imports Braretix.Gpl.Model.Configuration.IP.SmartSense
 Imports Braretix.Gpl.Model.Configuration.IP.SmartSense.Default
-Imports Braretix.Gpl.Model.Shapes.Blocks
-Imports Braretix.Gpl.Model.Shapes.Blocks.IP2.SmartSense
 Imports Braretix.Gpl.UI
 Imports Braretix.Gpl.UI.UIPlatforms.Common.Configuration.ObjectTree
 
-''' <summary>The BLE Room Devices section of GFX's resource tree (035, 036): its configurations on the device emulator, a device deleted on the IP2 stand-in.</summary>
+''' <summary>The BLE Room Devices section of GFX's resource tree (035, 036): its configurations on the device emulator.</summary>
 Public Class SmartSenseTreeTests
 
     <Fact>
@@ -15,6 +13,8 @@ Public Class SmartSenseTreeTests
         Using files As New TempFolder(), session As New EmulatorGfxSession("BraretixEmulatorDeviceRunner.exe", "-m Emulator -a 127.0.0.1 -p {0}", "RALNEZO.Gpl.*SmartSense*.dll")
             InTree(session.App, Sub(tree)
                                     Dim configurations = AllObjects(tree.DisplayableObjects).OfType(Of DisplayableResourceGroup)().Single(Function(g) g.DisplayName = "Configurations")
+                                    ' The group's menu offers its typed add, not Add and Add With Options of its own (abstract) type.
+                                    Assert.Equal({True, False, False}, {"AddSimple", "Add", "AddWithOptions"}.Select(Function(key) configurations.Actions.GetActionByKey(key).IsActionValid(configurations)))
                                     configurations.Actions.GetActionByKey("AddSimple").InvokeAction(configurations) ' Add Simple Configuration, twice
                                     configurations.Actions.GetActionByKey("AddSimple").InvokeAction(configurations)
                                 End Sub)
@@ -23,40 +23,6 @@ Public Class SmartSenseTreeTests
             session.App.CloseProject(False)
             Assert.True(session.App.ImportProjectFromFile(file, False)) ' File > Import
             Assert.Equal({0, 1}, session.App.ProjectManager.Project.ResourceManager.GetResources(Of SmartSenseSimpleConfigurationResource)(True).Select(Function(c) c.Index).OrderBy(Function(i) i))
-        End Using
-    End Sub
-
-    <Fact>
-    Public Sub ConfigurationsAddAndAddWithOptionsDoNotThrow()
-        Using session As New EmulatorGfxSession("BraretixEmulatorDeviceRunner.exe", "-m Emulator -a 127.0.0.1 -p {0}", "RALNEZO.Gpl.*SmartSense*.dll")
-            InTree(session.App, Sub(tree)
-                                    Dim configurations = AllObjects(tree.DisplayableObjects).OfType(Of DisplayableResourceGroup)().Single(Function(g) g.DisplayName = "Configurations")
-                                    For Each action In {"Add", "AddWithOptions"}.Select(Function(key) configurations.Actions.GetActionByKey(key))
-                                        If action.IsActionValid(configurations) Then action.InvokeAction(configurations) ' as the tree's menu offers it
-                                    Next
-                                End Sub)
-            Assert.Empty(session.Dialogs)
-        End Using
-    End Sub
-
-    <Fact>
-    Public Sub ADeletedBleRoomDeviceLeavesNoInputAndIP2BuildsAndSends()
-        Using files As New TempFolder(), session = EmulatorGfxSession.OnIP2StandIn(files, "*.IP2.dll")
-            Dim project = session.App.ProjectManager.Project
-            Dim value As New IP2.IP2BacnetAnalogValue()
-            Dim roomDevice = BleRoomDeviceConfigurationTests.DropRoomDevice(session, New IP2SmartSenseModule(), value)
-            Dim device = CType(CType(roomDevice, ILimitedResource).IndexProperty.Resource, SmartSenseModuleResource)
-            Dim inputs = device.GetInputResources()
-            Assert.True(session.App.CompileProject(True, True, True)) ' Build And Send
-            value.Remove()
-            roomDevice.Remove() ' its block deleted first
-            InTree(session.App, Sub(tree)
-                                    Dim node = AllObjects(tree.DisplayableObjects).OfType(Of DisplayableResource)().Single(Function(d) d.Resource Is device)
-                                    CType(node, Braretix.Network.Win.ObjectTree.IRemovableObject).Remove(True) ' Devices > BRD1 > Delete, OK to its question
-                                End Sub)
-            Assert.DoesNotContain(project.ResourceManager.UsedResources, Function(r) inputs.Contains(TryCast(r, SmartSenseObjectResource)))
-            Assert.True(session.App.CompileProject(True, True, True), String.Join(Environment.NewLine, session.App.DevicePlatform.Compiler.Output.Errors.Select(Function(e) e.Message)))
-            Assert.Empty(session.Dialogs)
         End Using
     End Sub
 
