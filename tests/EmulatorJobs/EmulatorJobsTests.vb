@@ -105,6 +105,10 @@ Public Class EmulatorJobsTests
 
     <Fact>
     Public Sub LiveDebuggingShowsTheOutputsTheWatchListAndTheLiveTrendLog()
+        WithTrendLogSettingsHeld(AddressOf DebugWithALiveTrendLog) ' the trend log window saves its settings as the session closes it
+    End Sub
+
+    Private Sub DebugWithALiveTrendLog()
         Using session As New EmulatorGfxSession(Emulator, "-m Emulator -a 127.0.0.1 -p {0}")
             Dim add = AddProgram(session)
             Dim sheet = session.App.ProjectManager.Project.Documents.OfType(Of DrawingDocument)().First()
