@@ -124,11 +124,16 @@ Public Class GfxLonBuildTests
             connected.SetValue(runtime, Nothing)
             Using handler = CType(If(connection, Function() New LnsConnectionHandler())(), Control), main As New Forms.Main(), guard As New Timer() With {.Interval = 3000}
                 Dim dialogs As New List(Of String)
+                Dim seen As New List(Of Form)
                 AddHandler guard.Tick, Sub()
-                                           For Each dialog In Application.OpenForms.OfType(Of Form)().Where(Function(f) f.Modal).ToList()
+                                           ' A window is closed once it was open at the tick before: one the test answers itself (a busy
+                                           ' machine may run this tick before the test's) is left to the test.
+                                           Dim open = Application.OpenForms.OfType(Of Form)().Where(Function(f) f.Modal).ToList()
+                                           For Each dialog In open.Where(Function(f) seen.Contains(f))
                                                dialogs.Add(dialog.Text)
                                                dialog.Close()
                                            Next
+                                           seen = open
                                        End Sub
                 guard.Start()
                 main.Show()
