@@ -44,7 +44,8 @@ Public Class ShortStackReopenedProjectTests
 
     ''' <summary>
     ''' A hardware input set to another interpretation and signal type and a hardware output to another signal type (which the
-    ''' controller's inputs and outputs offer) are written by the resource tree's OK and come back by Synchronize › Upload.
+    ''' controller's inputs and outputs offer) are written by the resource tree's OK and come back by Synchronize › Upload, into the
+    ''' resource tree too.
     ''' </summary>
     <Fact>
     Public Sub AHardwareInputAndOutputAreWrittenByOKAndComeBackByUpload()
@@ -56,7 +57,10 @@ Public Class ShortStackReopenedProjectTests
                 input.SignalInterpretation.Value = InputSignalInterpretation.Linear
                 input.SignalType.Value = InputSignalType.Voltage0To10Volts
                 output.SignalType.Value = OutputSignalType.Analog0To10Volts
+                Dim entry = input.LookupTable.Value.Entries(1)
+                entry.XValue.Value = 8
                 ShortStackConstantsTests.ConfigureAndOK(app)
+                entry.XValue.Value = 3
                 input.SignalInterpretation.Value = InputSignalInterpretation.Disconnected
                 input.SignalType.Value = InputSignalType.Resistance
                 output.SignalType.Value = OutputSignalType.Unassigned
@@ -64,6 +68,12 @@ Public Class ShortStackReopenedProjectTests
                 Assert.Equal(InputSignalInterpretation.Linear, input.SignalInterpretation.Value)
                 Assert.Equal(InputSignalType.Voltage0To10Volts, input.SignalType.Value)
                 Assert.Equal(OutputSignalType.Analog0To10Volts, output.SignalType.Value)
+                ' The resource tree, opened before, shows them (its view models, kept by the project), the table's entries too.
+                Dim viewModels = app.ProjectManager.Project.ViewModelManager
+                Assert.Equal(InputSignalInterpretation.Linear, viewModels.GetViewModelObject(input, False).Properties("SignalInterpretation").Value)
+                Assert.Equal(InputSignalType.Voltage0To10Volts, viewModels.GetViewModelObject(input, False).Properties("SignalType").Value)
+                Assert.Equal(OutputSignalType.Analog0To10Volts, viewModels.GetViewModelObject(output, False).Properties("SignalType").Value)
+                Assert.Equal(8.0!, viewModels.GetViewModelObject(entry, False).Properties("XValue").Value)
                 Assert.Empty(dialogs)
             End Sub)
     End Sub

@@ -773,6 +773,14 @@ Namespace Configuration.ShortStack
 						resource.BeginUpdate()
 						resource.AssignConfigurationData(New BinaryResourceConfigurationData(manager.Platform.Device.GetService(Of ILonService)().ReadFtpFile(entry.FileId, entry.FileOffset + entry.ElementLength * resource.Index + entry.OffsetBefore, entry.ElementLength - entry.OffsetBefore)), False)
 						resource.EndUpdate()
+						' The values are assigned without events, so the project's view models of the resource and of its lookup tables' entries (the resource tree's) read them again
+						Dim viewModels = resource.Project.ViewModelManager
+						For Each table In resource.Properties.OfType(Of LookupTableProperty)()
+							For Each tableEntry In table.Value.Entries
+								viewModels.GetViewModelObject(tableEntry, False)?.ReinitializeValues()
+							Next
+						Next
+						viewModels.GetViewModelObject(resource, False)?.ReinitializeValues()
 					End If
 					For Each cpBinding As ConfigurationPropertyBindingInfo In resource.ConfigurationPropertyBindings
 						If resource.IsConfigurationPropertyBindingValid(cpBinding) Then
