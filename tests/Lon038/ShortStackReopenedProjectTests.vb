@@ -1,6 +1,8 @@
 Imports System.Windows.Forms
 Imports Braretix.Gpl.Model.Configuration
+Imports Braretix.Gpl.Model.Configuration.Common.ViewModel
 Imports Braretix.Gpl.Model.Configuration.ShortStack
+Imports Braretix.Gpl.Model.Configuration.ShortStack.ViewModel
 Imports Braretix.Gpl.Model.Shapes.Blocks.ShortStack
 Imports Braretix.Network.Data.Lon
 Imports Braretix.Network.Data.Lon.Drf
@@ -70,10 +72,11 @@ Public Class ShortStackReopenedProjectTests
                 Assert.Equal(OutputSignalType.Analog0To10Volts, output.SignalType.Value)
                 ' The resource tree, opened before, shows them (its view models, kept by the project), the table's entries too.
                 Dim viewModels = app.ProjectManager.Project.ViewModelManager
-                Assert.Equal(InputSignalInterpretation.Linear, viewModels.GetViewModelObject(input, False).Properties("SignalInterpretation").Value)
-                Assert.Equal(InputSignalType.Voltage0To10Volts, viewModels.GetViewModelObject(input, False).Properties("SignalType").Value)
-                Assert.Equal(OutputSignalType.Analog0To10Volts, viewModels.GetViewModelObject(output, False).Properties("SignalType").Value)
-                Assert.Equal(8.0!, viewModels.GetViewModelObject(entry, False).Properties("XValue").Value)
+                Dim inputView = CType(viewModels.GetViewModelObject(input, False), ShortStackHardwareInputResourceViewModel)
+                Assert.Equal(InputSignalInterpretation.Linear, inputView.SignalInterpretation.Value)
+                Assert.Equal(InputSignalType.Voltage0To10Volts, inputView.SignalType.Value)
+                Assert.Equal(OutputSignalType.Analog0To10Volts, CType(viewModels.GetViewModelObject(output, False), ShortStackHardwareOutputResourceViewModel).SignalType.Value)
+                Assert.Equal(8.0!, CType(viewModels.GetViewModelObject(entry, False), LookupTableEntryViewModel).XValue.Value)
                 Assert.Empty(dialogs)
             End Sub)
     End Sub
