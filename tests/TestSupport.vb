@@ -87,7 +87,12 @@ Public Module SchedulerWindow
             Using form As New Braretix.Scheduler.Main()
                 form.Show()
                 Windows.Forms.Application.DoEvents()
-                WithDiscoveredTemplatesHeld(Sub() test(port, form))
+                Try
+                    WithDiscoveredTemplatesHeld(Sub() test(port, form))
+                Finally
+                    ' The application first, while its window stands: a connection lost in between is then posted to a window that still exists.
+                    Braretix.Scheduler.SchedulerApplication.Instance?.Dispose()
+                End Try
             End Using
         Finally
             Braretix.Scheduler.SchedulerApplication.Instance?.Dispose()

@@ -242,7 +242,8 @@ Public Class GfxWizardTrendTests
                 GetType(GplApplication).GetField("m_ObjectServer", BindingFlags.Instance Or BindingFlags.NonPublic).SetValue(app, server) ' as its connection context gives it
                 app.ConnectToDevice(explorer.GetAllEntitiesOfType(Of IDevice)(server).Single(Function(d) d.Name = "Controller1"), True, False, True)
                 action(main, app)
-                server.CloseConnection() ' while the window that hears of it is open
+                app.ConnectToDevice(Nothing, False, False, False) ' the device's platform off, which else reports the lost connection to the window after it is gone
+                server.CloseConnection() ' while the window is open
                 server = Nothing
             End Using
         Finally

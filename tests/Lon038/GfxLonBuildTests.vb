@@ -161,6 +161,7 @@ Public Class GfxLonBuildTests
                 Finally
                     app.ConnectToDevice(Nothing, False, False, False)
                     CType(server, IEventSynchronizable).Synchronizer = Nothing ' as GFX's stop does before it closes the server
+                    GetType(GplApplication).GetField("m_ClosingApplication", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(app, True) ' the stop's too: a lost connection reported after is let be
                     server.CloseConnection()
                 End Try
             End Using
