@@ -70,11 +70,16 @@ Public NotInheritable Class EmulatorGfxSession
         Const Flags As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Static
         m_Registries = {GetType(Gpl.Model.Platforms.Platform), GetType(Gpl.UI.UIPlatforms.UIPlatform)}.Select(Function(t) CType(t.GetField("_RegisteredExtensionTypes", Flags).GetValue(Nothing), List(Of Tuple(Of Type, Type)))).ToList()
         m_Registered = m_Registries.Select(Function(r) r.ToList()).ToList()
+        Dim seen As New List(Of Form)
         AddHandler m_Guard.Tick, Sub()
-                                     For Each dialog In Application.OpenForms.OfType(Of Form)().Where(Function(f) f.Modal).ToList()
+                                     ' A window is closed once it was open at the tick before: one the test answers itself (a busy
+                                     ' machine may run this tick before the test's) is left to the test.
+                                     Dim open = Application.OpenForms.OfType(Of Form)().Where(Function(f) f.Modal).ToList()
+                                     For Each dialog In open.Where(Function(f) seen.Contains(f))
                                          Dialogs.Add(dialog.Text)
                                          dialog.Close()
                                      Next
+                                     seen = open
                                  End Sub
         m_Guard.Start()
         Main.Show()
