@@ -75,10 +75,10 @@ namespace Braretix.Network.Data.Rest.Authentication
          if (wwwAuthenticate == null)
             return false;
 
-         // The match is case-sensitive, so a header that starts with "Bearer realm=" does not
-         // count as bearer.
+         // The scheme name is matched without regard to case, so "Bearer realm=" also counts as
+         // bearer.
          var pattern = @"bearer realm=""(?<Realm>.+?)""";
-         var match = Regex.Match(wwwAuthenticate.Value.ToString(), pattern);
+         var match = Regex.Match(wwwAuthenticate.Value.ToString(), pattern, RegexOptions.IgnoreCase);
          if (match.Success)
             return true;
          return false;
