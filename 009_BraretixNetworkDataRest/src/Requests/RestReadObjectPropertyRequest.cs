@@ -27,6 +27,7 @@ namespace Braretix.Network.Data.Rest.Requests
             // -1 means no explicit time out; the TimeOut attribute reads this property through its
             // "{TimeOut}" template.
             TimeOut = -1;
+            PropArrayIndex = -1;
         }
     }
 }
