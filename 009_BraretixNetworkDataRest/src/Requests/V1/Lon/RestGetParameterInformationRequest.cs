@@ -90,11 +90,10 @@ namespace Braretix.Network.Data.Rest.Requests.V1.Lon
 
 
     /// <summary>
-    /// The query uses {ReadFromDevice}, but the class property is named FromDevice, so this
-    /// placeholder matches no property shown.
+    /// The query uses {FromDevice}, which matches the class property FromDevice.
     /// </summary>
     [Method(Method.GET)]
-    [ResourcePath("configuration-properties/{MemoryOffset}/value?from-device={ReadFromDevice}&encode=bin")]
+    [ResourcePath("configuration-properties/{MemoryOffset}/value?from-device={FromDevice}&encode=bin")]
     [ApiVersion(1)]
     public class RestReadConfigurationPropertyValueRequest
     {
