@@ -326,8 +326,8 @@ namespace Braretix.Network.Data.Rest.Services
         {
             byte[] response = null;
             // The loop runs retryCount times in total, so retryCount is the number of attempts,
-            // not extra retries; with 0 or less nothing is sent and null is returned.
-            for (int retry = 0; retry <= retryCount - 1; retry++)
+            // not extra retries; with 0 or less a single attempt is made.
+            for (int retry = 0; retry <= retryCount - 1 || retry == 0; retry++)
             {
                 try
                 {
