@@ -29,8 +29,6 @@ namespace Braretix.Network.Data.Rest.Services
 			ServiceManager.RegisterService("RestBacnet", typeof(V1.Bacnet.RestBacnetService));
 			ServiceManager.RegisterService("RestDeviceInformation", typeof(V1.IP.RestDeviceInformationService));
 			ServiceManager.RegisterService("RestDatabaseExploration", typeof(V1.IP.RestDatabaseExplorationService));
-
-			System.Net.ServicePointManager.ServerCertificateValidationCallback += new System.Net.Security.RemoteCertificateValidationCallback((sender, cert, chain, sslPolicyErrors) => true);
 		}
 
 		#endregion
@@ -43,6 +41,9 @@ namespace Braretix.Network.Data.Rest.Services
 			m_Log = NLog.LogManager.GetLogger("Network.Rest");
 
 			m_Client = new RestClient();
+			// A device shows its own self-signed certificate and is reached by its IP address, so only
+			// this client takes any certificate; the other connections of the process keep the usual check.
+			m_Client.RemoteCertificateValidationCallback = (sender, cert, chain, sslPolicyErrors) => true;
 			m_Client.AddHandler("text/plain", new PlainTextDeserializer());
 			m_Client.UserAgent = ApplicationInformation.ApplicationName.Replace(" ", "");
 			m_Client.UserAgent += "/";
