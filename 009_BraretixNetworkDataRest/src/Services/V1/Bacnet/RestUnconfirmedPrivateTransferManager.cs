@@ -53,58 +53,63 @@ namespace Braretix.Network.Data.Rest.Services.V1.Bacnet
 
       private void OnTimerElapsed(object sender, ElapsedEventArgs e)
       {
-         // The plain file service is preferred; the database file service is only consulted when
-         // no file service is registered.
-         IFileService fileService = Owner.GetService<IFileService>();
-         IDatabaseFileService databaseFileService = Owner.GetService<IDatabaseFileService>(); 
-         // Stays empty when neither service exists or the file is absent, so the parse loop below
-         // runs zero times.
-         byte[] fileContent = new byte[0];
          try
          {
-            if (fileService != null)
-               fileContent = fileService.ReadFile("bacnet/unconfirmed-private-transfers.bin");
-            else if (databaseFileService != null)
-               fileContent = databaseFileService.ReadFile(Owner, "bacnet/unconfirmed-private-transfers.bin");
-         }
-         catch (FileNotFoundException)
-         {
-            // File must not exist, then nothing to process : do nothing.
-         }
-         using (MemoryStream ms = new MemoryStream(fileContent))
-         {
-            // Needs at least two unread bytes to begin a record; a single trailing byte is
-            // ignored.
-            while (ms.Position < ms.Length - 1)
+            // The plain file service is preferred; the database file service is only consulted when
+            // no file service is registered.
+            IFileService fileService = Owner.GetService<IFileService>();
+            IDatabaseFileService databaseFileService = Owner.GetService<IDatabaseFileService>(); 
+            // Stays empty when neither service exists or the file is absent, so the parse loop below
+            // runs zero times.
+            byte[] fileContent = new byte[0];
+            try
             {
-               byte[] buffer = new byte[2];
-               // Each record starts with two 16-bit fields; the second read overwrites the first,
-               // so only the second field becomes the service number.
-               if (ms.Read(buffer, 0, 2) < 2 || ms.Read(buffer, 0, 2) < 2)
-                  break;
-               // Little-endian 16-bit value, e.g. bytes 0x34, 0x12 give 0x1234.
-               int serviceNumber = buffer[0] + (buffer[1] << 8);
-               buffer = new byte[4];
-               if (ms.Read(buffer, 0, 4) < 4)
-                  break;
-               int packetSize = BinaryConverter.ToInt32(buffer, Endianness.Little);
-               // A negative size or one larger than the bytes left ends parsing, dropping the rest
-               // of the file rather than throwing.
-               if (packetSize < 0 || packetSize > ms.Length - ms.Position)
-                  break;
-               buffer = new byte[packetSize];
-               ms.Read(buffer, 0, packetSize);
-
-               // Raised on the timer thread, once per record, in file order.
-               this.PrivateTransferMessageReceived?.Invoke(this, new PrivateTransferMessageReceivedEventArgs()
+               if (fileService != null)
+                  fileContent = fileService.ReadFile("bacnet/unconfirmed-private-transfers.bin");
+               else if (databaseFileService != null)
+                  fileContent = databaseFileService.ReadFile(Owner, "bacnet/unconfirmed-private-transfers.bin");
+            }
+            catch (FileNotFoundException)
+            {
+               // File must not exist, then nothing to process : do nothing.
+            }
+            using (MemoryStream ms = new MemoryStream(fileContent))
+            {
+               // Needs at least two unread bytes to begin a record; a single trailing byte is
+               // ignored.
+               while (ms.Position < ms.Length - 1)
                {
-                  ServiceNumber = serviceNumber,
-                  PrivateData = buffer
-               });
+                  byte[] buffer = new byte[2];
+                  // Each record starts with two 16-bit fields; the second read overwrites the first,
+                  // so only the second field becomes the service number.
+                  if (ms.Read(buffer, 0, 2) < 2 || ms.Read(buffer, 0, 2) < 2)
+                     break;
+                  // Little-endian 16-bit value, e.g. bytes 0x34, 0x12 give 0x1234.
+                  int serviceNumber = buffer[0] + (buffer[1] << 8);
+                  buffer = new byte[4];
+                  if (ms.Read(buffer, 0, 4) < 4)
+                     break;
+                  int packetSize = BinaryConverter.ToInt32(buffer, Endianness.Little);
+                  // A negative size or one larger than the bytes left ends parsing, dropping the rest
+                  // of the file rather than throwing.
+                  if (packetSize < 0 || packetSize > ms.Length - ms.Position)
+                     break;
+                  buffer = new byte[packetSize];
+                  ms.Read(buffer, 0, packetSize);
+
+                  // Raised on the timer thread, once per record, in file order.
+                  this.PrivateTransferMessageReceived?.Invoke(this, new PrivateTransferMessageReceivedEventArgs()
+                  {
+                     ServiceNumber = serviceNumber,
+                     PrivateData = buffer
+                  });
+               }
             }
          }
-
-         m_Timer.Start();
+         finally
+         {
+            m_Timer.Start();
+         }
       }
 
       public void Stop()
