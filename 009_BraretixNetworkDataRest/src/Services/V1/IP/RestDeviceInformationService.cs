@@ -83,9 +83,8 @@ namespace Braretix.Network.Data.Rest.Services.V1.IP
 		///<inheritdoc/>
 		public string HostId
 		{
-			// This getter does no refresh, so HostId stays null until something else triggers
-			// RefreshInformation.
-			get { return m_HostId; }
+			// This getter refreshes the cached information before returning HostId.
+			get { ((ISupportCaching)this).Refresh(); return m_HostId; }
 		}
 
 		///<inheritdoc/>
@@ -158,10 +157,9 @@ namespace Braretix.Network.Data.Rest.Services.V1.IP
 		{
 			get
 			{
-				// The list is created at construction and only cleared after that, so this refresh
-				// does not run unless the field is set to null.
-				if (m_DeviceExtensions == null)
-					RefreshInformation();
+				// The list is created at construction and only cleared after that, so the cached
+				// information is refreshed here instead of testing the field for null.
+				((ISupportCaching)this).Refresh();
 				return m_DeviceExtensions;
 			}
 		}
