@@ -118,7 +118,7 @@ namespace Braretix.Network.Data.Rest.Services.V1.Lon
         internal void FastSetRawValue(byte[] value)
         {
             // For internal use only
-            m_RawValue = value;
+            RawValue = value;
         }
 
         /// <summary>
@@ -272,9 +272,9 @@ namespace Braretix.Network.Data.Rest.Services.V1.Lon
             
             // An unknown type has no size of its own, so it takes the length of the bytes returned
             // by the server.
-            if (m_RootField is UnknownTreeNode)
+            if (RootFieldNode is UnknownTreeNode)
             {
-                ((UnknownTreeNode)m_RootField).SetSize(newRawValue.Length);
+                ((UnknownTreeNode)RootFieldNode).SetSize(newRawValue.Length);
             }
             
             RootFieldNode.InternalSetRawValue(newRawValue, false, false);
