@@ -54,7 +54,7 @@ namespace Braretix.Emulator.Device.Bacnet
             }
 
             // The lookup and the insert take separate locks, so two threads asking for the same
-            // missing object can both build it, and the second Add throws on the duplicate key.
+            // missing object can both build it; the insert keeps whichever was stored first.
             lock (m_Objects)
             {
                 if (m_Objects.ContainsKey(identifier.ToUInt32()))
@@ -140,6 +140,10 @@ namespace Braretix.Emulator.Device.Bacnet
             obj.Name = string.Format("{0} {1}", identifier.ObjectType, identifier.InstanceId);
             lock (m_Objects)
             {
+                if (m_Objects.ContainsKey(identifier.ToUInt32()))
+                {
+                    return m_Objects[identifier.ToUInt32()];
+                }
                 m_Objects.Add(identifier.ToUInt32(), obj);
 
                 // Keeps the device's ObjectList in step with the cache. This is skipped only while
