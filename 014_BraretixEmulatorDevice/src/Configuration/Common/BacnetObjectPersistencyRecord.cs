@@ -251,8 +251,8 @@ namespace Braretix.Emulator.Device.Configuration.Common
         }
 
         /// <summary>
-        /// float.Parse here uses the current culture while the writer uses the invariant one. A
-        /// decimal point can therefore read differently under a comma-decimal culture.
+        /// float.Parse here uses the invariant culture, as the writer does. A decimal point
+        /// therefore reads the same under a comma-decimal culture.
         /// </summary>
         protected override void ReadBacnetObjectProperties(BacnetObjectResource resource, XmlNode node)
         {
@@ -263,15 +263,15 @@ namespace Braretix.Emulator.Device.Configuration.Common
 
             if (priority1 != null)
             {
-                resource.WriteProperty(PropertyIdentifier.PresentValue, -1, 1, float.Parse(priority1.InnerText));
+                resource.WriteProperty(PropertyIdentifier.PresentValue, -1, 1, float.Parse(priority1.InnerText, System.Globalization.CultureInfo.InvariantCulture));
             }
             if (priority8 != null)
             {
-                resource.WriteProperty(PropertyIdentifier.PresentValue, -1, 8, float.Parse(priority8.InnerText));
+                resource.WriteProperty(PropertyIdentifier.PresentValue, -1, 8, float.Parse(priority8.InnerText, System.Globalization.CultureInfo.InvariantCulture));
             }
             if (priority16 != null)
             {
-                resource.WriteProperty(PropertyIdentifier.PresentValue, -1, 16, float.Parse(priority16.InnerText));
+                resource.WriteProperty(PropertyIdentifier.PresentValue, -1, 16, float.Parse(priority16.InnerText, System.Globalization.CultureInfo.InvariantCulture));
             }
         }
 
