@@ -58,9 +58,9 @@ namespace Braretix.Emulator.Device.Configuration.Common
                 StandardObject.TimeDelay = Convert.ToUInt32(config.Element("TimeDelay")?.Value);
 
                 NotifyType notifyType;
-                // This parses the NotificationClass text as a NotifyType. Numeric text is also
+                // This parses the NotifyType text as a NotifyType. Numeric text is also
                 // accepted by Enum.TryParse.
-                if (Enum.TryParse(config.Element("NotificationClass")?.Value, out notifyType))
+                if (Enum.TryParse(config.Element("NotifyType")?.Value, out notifyType))
                 {
                     StandardObject.NotifyType = notifyType;
                 }
@@ -164,7 +164,7 @@ namespace Braretix.Emulator.Device.Configuration.Common
         {
             if (base.OnCOVTriggering(oldEffectiveValue))
             {
-                return Math.Abs(ActualEffectiveValue.Value - oldEffectiveValue.Value) >= CovIncrement.Value;
+                return !oldEffectiveValue.HasValue || Math.Abs(ActualEffectiveValue.Value - oldEffectiveValue.Value) >= CovIncrement.Value;
             }
 
             return false;
