@@ -116,7 +116,7 @@ namespace Braretix.Emulator.Device.Configuration.Common
 				StandardObject.EventDetectionEnable = Convert.ToBoolean(element.Element("EventDetectionEnable")?.Value);
 				StandardObject.TimeDelay = Convert.ToUInt32(element.Element("TimeDelay")?.Value);
 				NotifyType parsedNotifyType;
-				if (Enum.TryParse(element.Element("NotificationClass")?.Value, out parsedNotifyType))
+				if (Enum.TryParse(element.Element("NotifyType")?.Value, out parsedNotifyType))
 				{
 					StandardObject.NotifyType = parsedNotifyType;
 				}
