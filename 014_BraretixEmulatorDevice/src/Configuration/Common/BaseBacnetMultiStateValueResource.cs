@@ -77,14 +77,16 @@ namespace Braretix.Emulator.Device.Configuration.Common
 				StandardObject.EventDetectionEnable = Convert.ToBoolean(element.Element("EventDetectionEnable")?.Value);
 				StandardObject.TimeDelay = Convert.ToUInt32(element.Element("TimeDelay")?.Value);
 				NotifyType parsedNotifyType;
-				// NotifyType is parsed from the NotificationClass element and only set when the
+				// NotifyType is parsed from its own NotifyType element and only set when the
 				// text names a NotifyType member; otherwise the previous value stays.
-				if (Enum.TryParse(element.Element("NotificationClass")?.Value, out parsedNotifyType))
+				if (Enum.TryParse(element.Element("NotifyType")?.Value, out parsedNotifyType))
 				{
 					StandardObject.NotifyType = parsedNotifyType;
 				}
 				if (element.Element("AlarmValues") != null)
 				{
+					StandardObject.AlarmValues.Clear();
+					StandardObject.FaultValues.Clear();
 					StandardObject.AlarmValues.AddRange(element
 						.Element("AlarmValues")
 						.Elements()
