@@ -195,10 +195,12 @@ namespace Braretix.Emulator.Device.Configuration.Common
             this.StandardObject.ProportionalConstant = Convert.ToSingle(element.Element(nameof(Loop.ProportionalConstant))?.Value);
             this.StandardObject.IntegralConstant = Convert.ToSingle(element.Element(nameof(Loop.IntegralConstant))?.Value);
             this.StandardObject.DerivativeConstant = Convert.ToSingle(element.Element(nameof(Loop.DerivativeConstant))?.Value);
-            // Units are parsed from the CovIncrement element, which must therefore hold an
-            // EngineeringUnits name, while CovIncrement below reads the same element as an
-            // integer.
-            this.StandardObject.ControlledVariableUnits = (EngineeringUnits)Enum.Parse(typeof(EngineeringUnits), element.Element(nameof(CovIncrement))?.Value);
+            // Units are parsed from the ControlledVariableUnits element, which must hold an
+            // EngineeringUnits name or number; without that element the units stay.
+            if (element.Element(nameof(Loop.ControlledVariableUnits)) != null)
+            {
+                this.StandardObject.ControlledVariableUnits = (EngineeringUnits)Enum.Parse(typeof(EngineeringUnits), element.Element(nameof(Loop.ControlledVariableUnits)).Value);
+            }
             this.StandardObject.Bias = Convert.ToSingle(element.Element(nameof(Loop.Bias))?.Value);
             this.StandardObject.Action = (Action)Enum.Parse(typeof(Action), element.Element(nameof(Loop.Action))?.Value);
 
