@@ -76,12 +76,14 @@ namespace Braretix.Emulator.Device.Configuration.Common.Extensions
             // active adds 90, until the token source is cancelled by a non-Active value.
             if (actualValue == BinaryPV.Active)
             {
-                binaryResource.ElapsedActiveTimeTokenSource = new CancellationTokenSource();
+                binaryResource.ReleaseTokenSource();
+                var tokenSource = new CancellationTokenSource();
+                binaryResource.ElapsedActiveTimeTokenSource = tokenSource;
                 Task.Run(async () =>
                 {
-                    // The loop checks the token source on the resource each pass, so replacing
-                    // that source changes which cancellation stops this task.
-                    while (!binaryResource.ElapsedActiveTimeTokenSource.IsCancellationRequested)
+                    // The loop checks the token source it was started with each pass, so only
+                    // cancelling that source stops this task.
+                    while (!tokenSource.IsCancellationRequested)
                     {
                         await Task.Delay(1000);
                         lock (binaryResource.ElapsedActiveTimeLock)
@@ -92,7 +94,7 @@ namespace Braretix.Emulator.Device.Configuration.Common.Extensions
                     }
 
                     LoggingProvider.Bacnet.Debug($"ElapsedActiveTime for {binaryResource.BacnetResource.BacnetObjectIdentifier} stopped");
-                }, binaryResource.ElapsedActiveTimeTokenSource.Token);
+                }, tokenSource.Token);
             }
             else
             {
