@@ -156,10 +156,9 @@ namespace Braretix.Emulator.Device.Configuration.Common.IO
                     AsAnalogInput.Deadband = Convert.ToSingle(configurationElement.Element("DeadBand")?.Value);
                     AsAnalogInput.TimeDelay = Convert.ToUInt32(configurationElement.Element("TimeDelay")?.Value);
                     NotifyType notificationClass;
-                    // The NotificationClass element is read twice: as a NotifyType name here and
-                    // as a number for NotificationClass below. The notify type is set only when
+                    // The notify type is read from its own NotifyType element and set only when
                     // the text parses, so an earlier value stays otherwise.
-                    if (Enum.TryParse(configurationElement.Element("NotificationClass")?.Value, out notificationClass))
+                    if (Enum.TryParse(configurationElement.Element("NotifyType")?.Value, out notificationClass))
                     {
                         AsAnalogInput.NotifyType = notificationClass;
                     }
@@ -185,7 +184,7 @@ namespace Braretix.Emulator.Device.Configuration.Common.IO
 
                     AsBinaryInput.TimeDelay = Convert.ToUInt32(configurationElement.Element("TimeDelay")?.Value);
                     NotifyType notificationClass;
-                    if (Enum.TryParse(configurationElement.Element("NotificationClass")?.Value, out notificationClass))
+                    if (Enum.TryParse(configurationElement.Element("NotifyType")?.Value, out notificationClass))
                     {
                         AsBinaryInput.NotifyType = notificationClass;
                     }
@@ -229,16 +228,18 @@ namespace Braretix.Emulator.Device.Configuration.Common.IO
 
                     AsMultiStateInput.TimeDelay = Convert.ToUInt32(configurationElement.Element("TimeDelay")?.Value);
                     NotifyType notificationClass;
-                    if (Enum.TryParse(configurationElement.Element("NotificationClass")?.Value, out notificationClass))
+                    if (Enum.TryParse(configurationElement.Element("NotifyType")?.Value, out notificationClass))
                     {
                         AsMultiStateInput.NotifyType = notificationClass;
                     }
 
                     if (configurationElement.Element("AlarmValues") != null)
                     {
-                        // Alarm and fault values are appended, not replaced, so a reload keeps
-                        // earlier entries. FaultValues is read only when AlarmValues exists, and
+                        // Alarm and fault values are cleared first, so a reload replaces earlier
+                        // entries. FaultValues is read only when AlarmValues exists, and
                         // the FaultValues element must then be present as well.
+                        AsMultiStateInput.AlarmValues.Clear();
+                        AsMultiStateInput.FaultValues.Clear();
                         AsMultiStateInput.AlarmValues.AddRange(configurationElement.Element("AlarmValues").Elements()
                                                                .Select(elt => (uint)elt).ToList());
                         AsMultiStateInput.FaultValues.AddRange(configurationElement.Element("FaultValues").Elements()
@@ -478,7 +479,7 @@ namespace Braretix.Emulator.Device.Configuration.Common.IO
             // is not reported but 20.0 to 20.5 is.
             bool result = base.OnCOVTriggering(oldEffectiveValue);
             if (this.SignalCategory == SignalCategoryEnum.Analog)
-                result &= Math.Abs(this.ActualEffectiveValue.Value - (float)oldEffectiveValue) >= this.CovIncrement.Value;
+                result &= !oldEffectiveValue.HasValue || Math.Abs(this.ActualEffectiveValue.Value - oldEffectiveValue.Value) >= this.CovIncrement.Value;
             return result;
         }
 
