@@ -138,10 +138,10 @@ namespace Braretix.Emulator.Device.Configuration.Common.IO
                     AsAnalogOutput.Deadband = Convert.ToSingle(configurationElement.Element("DeadBand")?.Value);
                     AsAnalogOutput.TimeDelay = Convert.ToUInt32(configurationElement.Element("TimeDelay")?.Value);
 
-                    // NotifyType is parsed from the NotificationClass element as well, so it only
+                    // NotifyType is parsed from its own NotifyType element, so it only
                     // changes when that text names a NotifyType member; otherwise the previous
                     // value is kept.
-                    if (Enum.TryParse(configurationElement.Element("NotificationClass")?.Value, out NotifyType notifyType))
+                    if (Enum.TryParse(configurationElement.Element("NotifyType")?.Value, out NotifyType notifyType))
                     {
                         AsAnalogOutput.NotifyType = notifyType;
                     }
@@ -152,7 +152,7 @@ namespace Braretix.Emulator.Device.Configuration.Common.IO
                     {
                         AsAnalogOutput.EventEnable = new BitString<EventTransitionBits>(Helper.Instance.ReadEnumValues<EventTransitionBits>(configurationElement.Element("EventEnable")));
                     }
-                    // The same NotificationClass text is converted to a number here; a non-numeric
+                    // The NotificationClass text is converted to a number here; a non-numeric
                     // value makes Convert.ToUInt32 throw.
                     AsAnalogOutput.NotificationClass = Convert.ToUInt32(configurationElement.Element("NotificationClass")?.Value);
                 }
@@ -173,7 +173,7 @@ namespace Braretix.Emulator.Device.Configuration.Common.IO
                     AsBinaryOutput.EventDetectionEnable = Convert.ToBoolean(configurationElement.Element("EventDetectionEnable")?.Value);
                     AsBinaryOutput.TimeDelay = Convert.ToUInt32(configurationElement.Element("TimeDelay")?.Value);
 
-                    if (Enum.TryParse(configurationElement.Element("NotificationClass")?.Value, out NotifyType nType))
+                    if (Enum.TryParse(configurationElement.Element("NotifyType")?.Value, out NotifyType nType))
                     {
                         AsBinaryOutput.NotifyType = nType;
                     }
