@@ -19,6 +19,7 @@ namespace Braretix.Emulator.Device.Configuration
 
 		private Dictionary<string, FileSystemWatcher> m_Watchers = new Dictionary<string, FileSystemWatcher>(); // keys are always lower-cased but the values keep their case
 		private Dictionary<string, DateTime> m_FilesLastUpdateNotification = new Dictionary<string, DateTime>();
+		private HashSet<string> m_FilesPendingUpdateNotification = new HashSet<string>();
 		private Dictionary<string, CancellationTokenSource> m_FileDeletedEventCancellations = new Dictionary<string, CancellationTokenSource>();
 		private const int MaxWaitingTimeToDeleteFile = 1000;
 
@@ -61,6 +62,7 @@ namespace Braretix.Emulator.Device.Configuration
 					watcher.Value.Changed -= OnFileSystemWatcherEvent;
 					watcher.Value.Created -= OnFileSystemWatcherEvent;
 					watcher.Value.Deleted -= OnFileSystemWatcherEvent;
+					watcher.Value.Renamed -= OnFileSystemWatcherRenamed;
 				}
 				m_Watchers.Clear();
 			}
@@ -116,6 +118,7 @@ namespace Braretix.Emulator.Device.Configuration
 				watcher.Changed += OnFileSystemWatcherEvent;
 				watcher.Created += OnFileSystemWatcherEvent;
 				watcher.Deleted += OnFileSystemWatcherEvent;
+				watcher.Renamed += OnFileSystemWatcherRenamed;
 
 				watcher.IncludeSubdirectories = false;
 				watcher.EnableRaisingEvents = true;
@@ -155,6 +158,7 @@ namespace Braretix.Emulator.Device.Configuration
 					m_Watchers[watcherId].Changed -= OnFileSystemWatcherEvent;
 					m_Watchers[watcherId].Created -= OnFileSystemWatcherEvent;
 					m_Watchers[watcherId].Deleted -= OnFileSystemWatcherEvent;
+					m_Watchers[watcherId].Renamed -= OnFileSystemWatcherRenamed;
 					m_Watchers.Remove(watcherId);
 				}
 			}
@@ -175,6 +179,12 @@ namespace Braretix.Emulator.Device.Configuration
 			}
 
 			
+		}
+
+		private void OnFileSystemWatcherRenamed(object sender, RenamedEventArgs e)
+		{
+			OnFileSystemWatcherEvent(sender, new FileSystemEventArgs(WatcherChangeTypes.Deleted, Path.GetDirectoryName(e.OldFullPath), Path.GetFileName(e.OldFullPath)));
+			OnFileSystemWatcherEvent(sender, new FileSystemEventArgs(WatcherChangeTypes.Created, Path.GetDirectoryName(e.FullPath), Path.GetFileName(e.FullPath)));
 		}
 
 		private void HandleDirectoryChanged(FileSystemEventArgs e)
@@ -312,17 +322,39 @@ namespace Braretix.Emulator.Device.Configuration
 			CancelDelayedFileDeletedEvent(e);
 
 			var raiseEvent = false;
+			var raiseLater = false;
+			string key = e.FilePath.ToLower();
 
 			lock (m_FilesLastUpdateNotification)
 			{
 				// Notifications for one file less than a second apart are collapsed into one,
-				// because a single save often raises several Changed events.
+				// because a single save often raises several Changed events; a change inside that
+				// second is reported once the second has passed.
 				if (!m_FilesLastUpdateNotification.ContainsKey(e.FilePath.ToLower()) ||
 					DateTime.Now.Subtract(m_FilesLastUpdateNotification[e.FilePath.ToLower()]).TotalSeconds > 1)
 				{
 					m_FilesLastUpdateNotification[e.FilePath.ToLower()] = DateTime.Now;
 					raiseEvent = true;
 				}
+				else if (m_FilesPendingUpdateNotification.Add(key))
+				{
+					raiseLater = true;
+				}
+			}
+
+			if (raiseLater)
+			{
+				Task.Delay(1000).ContinueWith((antecedent) =>
+				{
+					lock (m_FilesLastUpdateNotification)
+					{
+						m_FilesPendingUpdateNotification.Remove(key);
+					}
+					if (File.Exists(e.FilePath))
+					{
+						OnFileChangeDetected(e);
+					}
+				});
 			}
 
 			if (raiseEvent && EnableRaisingEvents)
