@@ -85,8 +85,11 @@ namespace Braretix.Emulator.Device.Configuration.IP.IO
         case IPMemoryElement.SensorInputUpdateReceived:
           base.WriteMemoryElementValue((int)IPMemoryElement.UpdateReceived, value);
           break;
+        case IPMemoryElement.SensorInputAlarmInhibit:
+          IPExtensions.SetAlarmInhibitInput(this, Convert.ToBoolean(value));
+          break;
         default:
-          // An element outside the four mapped ones is rejected rather than ignored, so a wrong
+          // An element outside the handled ones is rejected rather than ignored, so a wrong
           // binding shows up at once.
           throw new NotSupportedException(string.Format("{0}::WriteMemoryElementValue::default::the MemoryElement {1} not supported.", GetType().Name, memoryElementType));
       }
