@@ -52,8 +52,8 @@ namespace Braretix.Emulator.Device.Configuration.IP.IO.VAV
           int index = ((this.Manager.Emulator.GetService<ControlEngine.ControlEngine>() as IBacnetControlEngine).DefaultPriorityArrayWriteIndex);
           this.WriteProperty(PropertyIdentifier.PresentValue, -1, index, value);
           break;
-        case IPMemoryElement.DiffPressureMaxScale:
-          // Max scale is accepted and ignored so writes to it do not throw.
+        case IPMemoryElement.DiffPressureZeroCalib:
+          // Zero calibration is accepted and ignored so writes to it do not throw.
           break;
         case IPMemoryElement.DiffPressureAlarmInhibit:
           //Binding the alarm inhibit with the alarm inhibit input
