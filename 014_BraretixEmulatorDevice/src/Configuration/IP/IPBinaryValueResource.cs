@@ -135,9 +135,9 @@ namespace Braretix.Emulator.Device.Configuration.IP
 			switch ((IPMemoryElement)memoryElementType)
 			{
 				case IPMemoryElement.BinaryValue:
-					// Only exactly 0 or 1 is written, so NaN never reaches the ternary and cannot
-					// clear priority 16, and any other value is ignored without error.
-					if (value == 0 || value == 1)
+					// Only exactly 0, 1 or NaN is written; NaN clears priority 16, and any other
+					// value is ignored without error.
+					if (value == 0 || value == 1 || float.IsNaN(value))
 						WriteProperty(PropertyIdentifier.PriorityArray, -1, 16, float.IsNaN(value) ? null : (object)(BinaryPV)value);
 
 					break;
