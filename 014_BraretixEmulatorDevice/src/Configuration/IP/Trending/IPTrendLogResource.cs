@@ -99,7 +99,7 @@ namespace Braretix.Emulator.Device.Configuration.IP.Trending
             if (configurationElement != null)
             {
                 StandardObject.EventDetectionEnable = Convert.ToBoolean(configurationElement.Element("EventDetectionEnable")?.Value);
-                if (Enum.TryParse(configurationElement.Element("NotificationClass")?.Value, out NotifyType notifyType))
+                if (Enum.TryParse(configurationElement.Element("NotifyType")?.Value, out NotifyType notifyType))
                 {
                     StandardObject.NotifyType = notifyType;
                 }
@@ -317,12 +317,12 @@ namespace Braretix.Emulator.Device.Configuration.IP.Trending
                 // also accept manual triggers.
                 if (LoggingType.Value != BacnetIPTrendLoggingType.Triggered && LoggingProvider.Bacnet.IsDebugEnabled)
                 {
-                    // Both messages dereference TargetResource, which is null until second-chance
-                    // configuration has found the target.
-                    LoggingProvider.Bacnet.Debug($"** WARNING ** TrendLog for {TargetResource.AsBacnetResource.BacnetObjectIdentifier} is triggered while it's not configured so {LoggingType.Value}");
+                    // TargetResource is null until second-chance configuration has found the
+                    // target.
+                    LoggingProvider.Bacnet.Debug($"** WARNING ** TrendLog for {TargetResource?.AsBacnetResource.BacnetObjectIdentifier} is triggered while it's not configured so {LoggingType.Value}");
                 }
                 TrendTrigger = true;
-                LoggingProvider.Bacnet.Debug($"TrendLog is triggered for {TargetResource.AsBacnetResource.BacnetObjectIdentifier}");
+                LoggingProvider.Bacnet.Debug($"TrendLog is triggered for {TargetResource?.AsBacnetResource.BacnetObjectIdentifier}");
                 RecordSnapshot();
             }
             else if (!pulseValue)
@@ -337,6 +337,10 @@ namespace Braretix.Emulator.Device.Configuration.IP.Trending
             // The timer is unregistered before clearing so no snapshot is written for a deleted
             // log.
             Manager.Emulator.GetService<TimeService>().UnregisterForTimeIntervalNotification(OnTimerCallback);
+            if (TargetResource != null)
+            {
+                TargetResource.COVTriggered -= OnCOVTrigger;
+            }
             ClearTrendLogs();
         }
         #endregion methods
