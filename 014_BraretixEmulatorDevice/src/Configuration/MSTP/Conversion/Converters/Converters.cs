@@ -321,10 +321,10 @@ namespace Braretix.Emulator.Device.Configuration.MSTP.Conversion.Converters
                 byte alarmField = data[startPosition + b];
                 for (int i = 0; i < 8; ++i)
                 {
-                    // The value written is (bit + 1) * (byte + 1), e.g. bit 2 of byte 1 gives 6;
-                    // items are renumbered consecutively from Item1.
+                    // The mask is big-endian, so the value written is (3 - byte) * 8 + bit + 1,
+                    // e.g. bit 2 of byte 2 gives 11; items are renumbered consecutively from Item1.
                     if ((alarmField & (1 << i)) != 0)
-                        bitFields.Add(new XElement($"Item{bitFields.Count + 1}", (i + 1) * (b + 1)));
+                        bitFields.Add(new XElement($"Item{bitFields.Count + 1}", (3 - b) * 8 + i + 1));
                 }
             }
 
