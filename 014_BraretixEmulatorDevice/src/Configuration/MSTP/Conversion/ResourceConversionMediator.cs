@@ -54,8 +54,9 @@ namespace Braretix.Emulator.Device.Configuration.MSTP.Conversion
 
             int dataPosition = 0;
             int filePosition = e.StartPosition;
-            // Each pass consumes one resource element, so a write that spans several elements is
-            // decoded element by element. The data and file positions move together.
+            // Each pass consumes one resource element, or the rest of the element the write
+            // starts inside, so a write that spans several elements is decoded element by element.
+            // The data and file positions move together.
             while (dataPosition < e.Data.Length)
             {
                 var numberOfBytesHandled = WriteResourceFromDataAtPosition(dataPosition, filePosition, e.Data);
@@ -90,6 +91,14 @@ namespace Braretix.Emulator.Device.Configuration.MSTP.Conversion
             var resourceNumber = ((filePosition - resourceMapEntry.FileOffset) / resourceMapEntry.ElementLength) + 1; // Resources are numbered from 1 to {elementCount}.
             LoggingProvider.BacnetMSTP.Trace(string.Format("Resource of type {0} index={1} has been changed", resourceMapEntry.Name, resourceNumber));
 
+            // A write that starts inside an element is not decoded; the position moves on to the
+            // next element start.
+            var offsetInElement = (filePosition - resourceMapEntry.FileOffset) % resourceMapEntry.ElementLength;
+            if (offsetInElement != 0)
+            {
+                LoggingProvider.BacnetMSTP.Debug(string.Format("Partial write inside resource type {0} index={1} is not decoded", resourceMapEntry.Name, resourceNumber));
+                return Math.Min(resourceMapEntry.ElementLength - offsetInElement, fullData.Length - dataPosition);
+            }
             // Near the end of the buffer only the remaining bytes are passed, so converters can
             // get fewer bytes than ElementLength.
             var data = fullData.GetRange(dataPosition, Math.Min(resourceMapEntry.ElementLength, fullData.Length - dataPosition));
@@ -113,8 +122,7 @@ namespace Braretix.Emulator.Device.Configuration.MSTP.Conversion
                 m_StateTextHelper = new StateTextHelper(data, BacnetDeviceTemplateManager.Instance.GetTemplateForModelType(Emulator.ModelType));
             }
 
-            // The position is assumed to sit at an element start. A write that begins mid-element
-            // still advances by a whole element.
+            // The position sits at an element start here, so it advances by a whole element.
             return resourceMapEntry.ElementLength;
         }
 
