@@ -50,9 +50,12 @@ namespace Braretix.Emulator.Device.Configuration.Persistency
         #region [Records management]
         public PersistencyRecord GetRecord(String ownerId)
         {
-            // Read without the lock that writers take.
-            if (m_RecordsById.ContainsKey(ownerId)) return m_RecordsById[ownerId];
-            return null;
+            // Read under the same lock that writers take.
+            lock (m_RecordsById)
+            {
+                if (m_RecordsById.ContainsKey(ownerId)) return m_RecordsById[ownerId];
+                return null;
+            }
         }
 
         public void AddOrUpdateRecord(PersistencyRecord record)
@@ -101,8 +104,8 @@ namespace Braretix.Emulator.Device.Configuration.Persistency
         }
 
         /// <summary>
-        /// Any failure, including a missing file or an unknown record type, is swallowed and leaves
-        /// the records cleared or partially loaded.
+        /// Any failure is swallowed: a missing or unreadable file leaves the records cleared, and a
+        /// record of an unknown type or with unreadable XML is skipped while the others still load.
         /// </summary>
         private void LoadFromFile()
         {
@@ -119,12 +122,17 @@ namespace Braretix.Emulator.Device.Configuration.Persistency
                     // Each record is rebuilt from the type name written by WriteXml, so the type
                     // needs a public parameterless constructor and must be resolvable by
                     // Type.GetType from that name.
-                    PersistencyRecord record = (PersistencyRecord)Activator.CreateInstance(Type.GetType(recordXml.SelectSingleNode("Type").InnerText));
-                    // Records whose type-specific read returns false are dropped.
-                    if (record.ReadFromXmlNode(this, recordXml))
+                    try
                     {
-                        m_RecordsById[record.OwnerId] = record;
+                        PersistencyRecord record = (PersistencyRecord)Activator.CreateInstance(Type.GetType(recordXml.SelectSingleNode("Type").InnerText));
+                        // Records whose type-specific read returns false are dropped.
+                        if (record.ReadFromXmlNode(this, recordXml))
+                        {
+                            m_RecordsById[record.OwnerId] = record;
+                        }
                     }
+                    catch (Exception)
+                    { }
                 }
             }
             catch (Exception)
