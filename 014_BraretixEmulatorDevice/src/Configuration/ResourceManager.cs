@@ -227,6 +227,7 @@ namespace Braretix.Emulator.Device.Configuration
         /// </summary>
         public void RemoveResource(Resource resource)
         {
+            lock (m_FilenameToResourceMappings)
             lock (m_Resources)
             {
                 Type type = resource.GetType();
@@ -257,8 +258,8 @@ namespace Braretix.Emulator.Device.Configuration
 
         public void RemoveResource(String filename)
         {
-            // Read without a lock; it can race with concurrent adds or removes from the background
-            // tasks.
+            // Read under the filename map lock, taken before m_Resources as in the other paths.
+            lock (m_FilenameToResourceMappings)
             if (m_FilenameToResourceMappings.ContainsKey(filename.ToLower()))
             {
                 RemoveResource(m_FilenameToResourceMappings[filename.ToLower()]);
