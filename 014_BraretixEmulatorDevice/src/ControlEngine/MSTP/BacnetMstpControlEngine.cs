@@ -96,9 +96,13 @@ namespace Braretix.Emulator.Device.ControlEngine.MSTP
 
         public override float ReadMemoryElementValue(int memoryElementType, int index)
         {
-            // Unlike the IP engine, an undefined element type is not caught here: info is null and
-            // the attribute lookup throws.
-            MemberInfo info = typeof( BacnetMstpMemoryElement ).GetField( Enum.GetName( typeof( BacnetMstpMemoryElement ), memoryElementType ) );
+            // An undefined element type has no enum field and falls back to the base engine.
+            string name = Enum.GetName( typeof( BacnetMstpMemoryElement ), memoryElementType );
+            if( name == null )
+            {
+                return base.ReadMemoryElementValue( memoryElementType, index );
+            }
+            MemberInfo info = typeof( BacnetMstpMemoryElement ).GetField( name );
 
             foreach(DefaultValueOfGroupAttribute attribute in info.GetCustomAttributes(typeof(DefaultValueOfGroupAttribute), false))
             {
