@@ -230,15 +230,18 @@ namespace Braretix.Emulator.Device.ControlEngine.StackBased
         {
             // Timers only exist once the program has read or written the timer memory element
             // type.
-            if (this.m_DeviceValues.ContainsKey (this.InternalTimerMemoryElementType))
+            lock (this.m_DeviceValues)
             {
-                foreach (var timerElement in this.m_DeviceValues[this.InternalTimerMemoryElementType])
+                if (this.m_DeviceValues.ContainsKey (this.InternalTimerMemoryElementType))
                 {
-                    // Timers count down by one per callback and stop at zero, never going
-                    // negative; a timer holding 0.5 drops to -0.5 once, then stays.
-                    if (timerElement.Value.Value > 0)
+                    foreach (var timerElement in this.m_DeviceValues[this.InternalTimerMemoryElementType])
                     {
-                        timerElement.Value.Value--;
+                        // Timers count down by one per callback and stop at zero, never going
+                        // negative; a timer holding 0.5 drops to -0.5 once, then stays.
+                        if (timerElement.Value.Value > 0)
+                        {
+                            timerElement.Value.Value--;
+                        }
                     }
                 }
             }
@@ -917,17 +920,20 @@ namespace Braretix.Emulator.Device.ControlEngine.StackBased
                 return this.ReadResourceValue (resourceType, index, memoryElementType);
             }
 
-            if (!m_DeviceValues.ContainsKey (memoryElementType))
+            lock (m_DeviceValues)
             {
-                m_DeviceValues[memoryElementType] = new Dictionary<int, IMemoryElementValue> ();
-            }
+                if (!m_DeviceValues.ContainsKey (memoryElementType))
+                {
+                    m_DeviceValues[memoryElementType] = new Dictionary<int, IMemoryElementValue> ();
+                }
 
-            if (!m_DeviceValues[memoryElementType].ContainsKey (index))
-            {
-                m_DeviceValues[memoryElementType][index] = this.CreateMemoryElementValueObject (memoryElementType, index);
-            }
+                if (!m_DeviceValues[memoryElementType].ContainsKey (index))
+                {
+                    m_DeviceValues[memoryElementType][index] = this.CreateMemoryElementValueObject (memoryElementType, index);
+                }
 
-            return m_DeviceValues[memoryElementType][index].Value;
+                return m_DeviceValues[memoryElementType][index].Value;
+            }
         }
 
         public virtual void WriteMemoryElementValue (int memoryElementType, int index, float value)
@@ -939,23 +945,26 @@ namespace Braretix.Emulator.Device.ControlEngine.StackBased
                 return;
             }
 
-            if (!m_DeviceValues.ContainsKey (memoryElementType))
+            lock (m_DeviceValues)
             {
-                m_DeviceValues[memoryElementType] = new Dictionary<int, IMemoryElementValue> ();
-            }
+                if (!m_DeviceValues.ContainsKey (memoryElementType))
+                {
+                    m_DeviceValues[memoryElementType] = new Dictionary<int, IMemoryElementValue> ();
+                }
 
-            if (!m_DeviceValues[memoryElementType].ContainsKey (index))
-            {
-                m_DeviceValues[memoryElementType][index] = this.CreateMemoryElementValueObject (memoryElementType, index);
-            }
+                if (!m_DeviceValues[memoryElementType].ContainsKey (index))
+                {
+                    m_DeviceValues[memoryElementType][index] = this.CreateMemoryElementValueObject (memoryElementType, index);
+                }
 
-            // Replace a NaN timer value with zero.
-            if (float.IsNaN(value) && memoryElementType == this.InternalTimerMemoryElementType)
-            {
-                value = 0f;
-            }
+                // Replace a NaN timer value with zero.
+                if (float.IsNaN(value) && memoryElementType == this.InternalTimerMemoryElementType)
+                {
+                    value = 0f;
+                }
 
-            m_DeviceValues[memoryElementType][index].Value = value;
+                m_DeviceValues[memoryElementType][index].Value = value;
+            }
         }
 
         /// <summary>
