@@ -120,22 +120,25 @@ namespace Braretix.Emulator.Device.DeviceEmulators
 
         /// <summary>
         /// Timer events can overlap on thread-pool threads; m_TickTasks is read and changed here
-        /// outside the lock.
+        /// under the lock.
         /// </summary>
         private void OnMainTimerElapsed( object sender, ElapsedEventArgs e )
         {
-            var completedTasks = new List<EventHandler>();
-            foreach ( var pair in m_TickTasks )
+            lock ( m_RegisteredCallbacks )
             {
-                if ( pair.Value.IsCompleted || pair.Value.IsFaulted )
+                var completedTasks = new List<EventHandler>();
+                foreach ( var pair in m_TickTasks )
                 {
-                    completedTasks.Add( pair.Key );
+                    if ( pair.Value.IsCompleted || pair.Value.IsFaulted )
+                    {
+                        completedTasks.Add( pair.Key );
+                    }
                 }
-            }
 
-            foreach ( var item in completedTasks )
-            {
-                m_TickTasks.Remove( item );
+                foreach ( var item in completedTasks )
+                {
+                    m_TickTasks.Remove( item );
+                }
             }
 
             lock ( m_RegisteredCallbacks )
