@@ -44,7 +44,7 @@ namespace Braretix.Emulator.Device.FileSystem
         /// <summary>
         /// List of files that are handled by the emulator engine.
         /// </summary>
-        private Dictionary<string, byte[]> m_VirtualFiles = new Dictionary<string, byte[]>();
+        private Dictionary<string, byte[]> m_VirtualFiles = new Dictionary<string, byte[]>(StringComparer.OrdinalIgnoreCase);
 
         #endregion
 
