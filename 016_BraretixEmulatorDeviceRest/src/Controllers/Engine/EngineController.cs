@@ -1,4 +1,5 @@
 using System;
+using System.Globalization;
 using System.Linq;
 using System.Net;
 using System.Net.Http;
@@ -258,8 +259,8 @@ namespace Braretix.Emulator.Device.Rest.Controllers.Engine
 
                 // The root element must be named Value. A missing node gives a null reference, and
                 // an unparsable number throws; both become a 500. Convert.ToSingle uses the
-                // current culture, so "1.5" may fail or misparse under a comma-decimal culture.
-                var newValue = Convert.ToSingle(doc.SelectSingleNode("/Value").InnerText);
+                // invariant culture, so "1.5" parses the same under any server culture.
+                var newValue = Convert.ToSingle(doc.SelectSingleNode("/Value").InnerText, CultureInfo.InvariantCulture);
 
                 Service.OverrideNetworkValue(objectIndex, newValue);
 
