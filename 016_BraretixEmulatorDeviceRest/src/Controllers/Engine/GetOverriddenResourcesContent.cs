@@ -38,16 +38,20 @@ namespace Braretix.Emulator.Device.Rest.Controllers.Engine
             reader.ReadStartElement("Override");
 
             ResourceReferences = new List<OverriddenObjectIdentifierReference>();
-            // Every element after the root is treated as one reference. Read() also reaches the
-            // child InstanceNumber and ObjectType elements, but ReadXml consumes them first, so
-            // each reference starts at an InstanceNumber element.
-            while (reader.Read())
+            // Each reference starts at an InstanceNumber element. ReadXml consumes it and its
+            // ObjectType element and stops on the node after them, so Read() moves on only past
+            // a node that is not an element.
+            while (!reader.EOF)
             {
                 if (reader.NodeType == XmlNodeType.Element)
                 {
                     OverriddenObjectIdentifierReference overrideReference = new OverriddenObjectIdentifierReference();
                     overrideReference.ReadXml(reader);
                     ResourceReferences.Add(overrideReference);
+                }
+                else
+                {
+                    reader.Read();
                 }
             }
         }
