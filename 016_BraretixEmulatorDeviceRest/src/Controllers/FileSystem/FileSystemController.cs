@@ -139,6 +139,7 @@ namespace Braretix.Emulator.Device.Rest.Controllers.FileSystem
             {
                 dto.WriteXml(writer);
             }
+            writer.WriteEndElement();
         }
     }
 
