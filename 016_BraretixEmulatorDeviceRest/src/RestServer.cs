@@ -30,7 +30,7 @@ namespace Braretix.Emulator.Device.Rest
             Task.Run(() =>
             {
                 Logger.Debug("Starting device emulator with arguments: " + Environment.CommandLine);
-                var options = SetupServerParameters(Environment.GetCommandLineArgs());
+                var options = SetupServerParameters(Environment.GetCommandLineArgs().Skip(1).ToArray());
                 if (options == null)
                 {
                     return;
