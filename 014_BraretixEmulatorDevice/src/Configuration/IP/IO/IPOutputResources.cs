@@ -6,6 +6,7 @@ namespace Braretix.Emulator.Device.Configuration.IP.IO
     using System.Linq;
     using Configuration.Common;
     using Configuration.Common.IO;
+    using Configuration.IP.Extensions;
     using DeviceEmulators;
     using DeviceEmulators.IP;
     using Network.Data.Bacnet;
@@ -70,7 +71,7 @@ namespace Braretix.Emulator.Device.Configuration.IP.IO
                     base.WriteMemoryElementValue(28, value);
                     break;
                 case 205:
-                    base.WriteMemoryElementValue(207, value);
+                    IPExtensions.SetAlarmInhibitInput(this, Convert.ToBoolean(value));
                     break;
                 default:
                     LoggingProvider.Bacnet.Trace($"** WARNING ** MemoryElement {memoryElementType} is not supported in emulator context on ByteLight group Resource {this.BacnetObjectIdentifier}");
@@ -150,7 +151,7 @@ namespace Braretix.Emulator.Device.Configuration.IP.IO
                     base.WriteMemoryElementValue(175, value);
                     break;
                 case 216:
-                    base.WriteMemoryElementValue(207, value);
+                    IPExtensions.SetAlarmInhibitInput(this, Convert.ToBoolean(value));
                     break;
                 default:
                     LoggingProvider.Bacnet.Trace($"** WARNING ** MemoryElement {memoryElementType} is not supported in emulator context on Sunblind Output Resource {this.BacnetObjectIdentifier}");
@@ -257,6 +258,9 @@ namespace Braretix.Emulator.Device.Configuration.IP.IO
                     break;
                 case 193:
                     base.WriteMemoryElementValue(175, value);
+                    break;
+                case 209:
+                    IPExtensions.SetAlarmInhibitInput(this, Convert.ToBoolean(value));
                     break;
                 // Writes to 134 and 140 are accepted and ignored; unlike the other outputs, any
                 // other element throws.
