@@ -62,6 +62,7 @@ namespace Braretix.Emulator.Device.Configuration.IP.IO.VAV
         case IPMemoryElement.InternalActuatorDamperTypeLsb:
           //we dont do anything with these, since they're just used to identify this resource
           break;
+        case IPMemoryElement.InternalActuatorPositionAlarmInhibit:
         case IPMemoryElement.InternalActuatorCommandAlarmInhibit:
           //Binding the alarm inhibit with the alarm inhibit input
           IPExtensions.SetAlarmInhibitInput(this, Convert.ToBoolean(value));
