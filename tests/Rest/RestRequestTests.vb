@@ -123,6 +123,32 @@ Public Class RestRequestTests
     End Sub
 
     <Fact>
+    Public Sub SignInAskingForBearerGetsTheCredentialsByPost()
+        m_Answer = Sub(q, r)
+                       If q.Url.AbsolutePath = "/api/rest/info" OrElse q.Headers("Authorization") IsNot Nothing Then
+                           r.StatusCode = 200
+                       Else
+                           r.AddHeader("WWW-Authenticate", "Bearer realm=""device""")
+                           r.StatusCode = 401
+                       End If
+                   End Sub
+        Dim client = NewClient()
+        client.Authenticator = New HttpBasicWithChallengeAndCookieAuthenticator("Basic dTpw")
+
+        client.Execute(RestRequestFactory.CreateRequest(New InformationRequest()))
+
+        Assert.Equal({"GET /api/rest/challenge", "GET /auth/signin", "POST /auth/signin", "GET /api/rest/info"}, m_Seen.Select(Function(x) x.Method & " " & x.Path))
+        Assert.Equal("Basic dTpw", m_Seen(2).Headers("Authorization"))
+    End Sub
+
+    <Fact>
+    Public Sub ConfigurationPropertyReadCarriesTheFromDeviceFlag()
+        Dim read As New Braretix.Network.Data.Rest.Requests.V1.Lon.RestReadConfigurationPropertyValueRequest() With {.MemoryOffset = 12, .FromDevice = True}
+
+        Assert.Equal("configuration-properties/12/value?from-device=True&encode=bin", RestRequestFactory.CreateRequest(read).Resource)
+    End Sub
+
+    <Fact>
     Public Sub PlainTextAnswerIsConvertedToTheAskedType()
         m_Answer = Sub(q, r)
                        r.ContentType = "text/plain"
