@@ -423,8 +423,8 @@ namespace Braretix.Network.Data.Rest.Services.V1.Bacnet
          byte[] response = null;
 
          // Makes up to retryCount attempts, sleeping only between them: retryCount 3 gives at most
-         // 3 sends and 2 sleeps. A retryCount of 0 or less sends nothing and returns null.
-         for (int idx = 0; idx <= retryCount - 1; idx++)
+         // 3 sends and 2 sleeps. A retryCount of 0 or less makes a single attempt.
+         for (int idx = 0; idx <= retryCount - 1 || idx == 0; idx++)
          {
             try
             {
