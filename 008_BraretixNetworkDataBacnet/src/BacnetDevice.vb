@@ -509,8 +509,8 @@ Partial Public Class BacnetDevice
 		' retryCount attempts in total. An exception on any attempt but the last is swallowed
 		' and followed by a sleep of retryTimer milliseconds; the last one propagates. A
 		' failed transaction returns Nothing without an exception and is not retried.
-		' retryCount of 0 or less sends nothing and returns Nothing.
-		For i As Integer = 0 To retryCount - 1
+		' retryCount of 0 or less makes a single attempt.
+		For i As Integer = 0 To Math.Max(retryCount, 1) - 1
 			Try
 				response = SendPrivateData(serviceNumber, data)
 
