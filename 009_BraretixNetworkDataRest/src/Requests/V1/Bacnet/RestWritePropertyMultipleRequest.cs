@@ -130,6 +130,7 @@ namespace Braretix.Network.Data.Rest.Requests.V1.Bacnet
         public RestReadObjectPropertyRequest()
         {
             TimeOut = -1;
+            PropArrayIndex = -1;
         }
     }
 }
