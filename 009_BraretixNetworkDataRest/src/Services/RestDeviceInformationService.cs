@@ -54,12 +54,11 @@ namespace Braretix.Network.Data.Rest.Services
         private string m_ModelId;
 
         /// <summary>
-        /// HostId is not refreshed on access, so it stays null until RefreshInformation has run at
-        /// least once.
+        /// HostId is read after the cached information is refreshed.
         /// </summary>
         public string HostId
         {
-            get { return m_HostId; }
+            get { this.Refresh(); return m_HostId; }
         }
         private string m_HostId;
 
@@ -131,12 +130,9 @@ namespace Braretix.Network.Data.Rest.Services
         {
             get
             {
-                // The list is created at construction and only cleared, never set to null, so this
-                // check never triggers a refresh.
-                if(m_DeviceExtensions == null)
-                {
-                    RefreshInformation();
-                }
+                // The list is created at construction and only cleared after that, so the cached
+                // information is refreshed here instead of testing the field for null.
+                this.Refresh();
 
                 return m_DeviceExtensions;
             }
