@@ -33,8 +33,8 @@ namespace Braretix.Network.Data.Rest.Services.V2.IP
         private int m_DeviceInstance = int.MinValue;
 
         /// <summary>
-        /// Starts as a non-null empty list, so the DeviceExtensions getter never triggers a refresh
-        /// on its own.
+        /// Starts as a non-null empty list, so the DeviceExtensions getter refreshes through the
+        /// cache instead of testing it for null.
         /// </summary>
         private List<ModuleExtensionInfo> m_DeviceExtensions = new List<ModuleExtensionInfo>();
 
@@ -74,12 +74,13 @@ namespace Braretix.Network.Data.Rest.Services.V2.IP
         }
 
         /// <summary>
-        /// Does not refresh, so it stays null until some other access has caused a platform read.
+        /// Read after the cached information is refreshed.
         /// </summary>
         public string HostId
         {
             get
             {
+                this.Refresh();
                 return m_HostId;
             }
         }
@@ -118,10 +119,7 @@ namespace Braretix.Network.Data.Rest.Services.V2.IP
         {
             get
             {
-                if (m_DeviceExtensions == null)
-                {
-                    RefreshInformation();
-                }
+                this.Refresh();
                 return m_DeviceExtensions;
             }
         }
