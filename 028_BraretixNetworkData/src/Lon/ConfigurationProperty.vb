@@ -319,8 +319,8 @@ Namespace Lon
             Dim isNew As Boolean
             Dim serverValue() As Byte = Me.GetRawValueFromServer(forceReadFromDevice)
             isNew = Not Me.RootFieldCreated
-            If TypeOf Me.m_RootField Is Drf.UnknownTreeNode Then
-                DirectCast(Me.m_RootField, Drf.UnknownTreeNode).SetSize(serverValue.Length)
+            If TypeOf Me.RootFieldNode Is Drf.UnknownTreeNode Then
+                DirectCast(Me.RootFieldNode, Drf.UnknownTreeNode).SetSize(serverValue.Length)
             End If
             Me.RootFieldNode.InternalSetRawValue(serverValue, False, False)
 
