@@ -153,21 +153,21 @@ Namespace Shapes.Blocks.ShortStack
             ' every incoming tag with the same TagName reads it back elsewhere on the page. A
             ' value only reaches its readers while the names match exactly.
             Dim flowCalibNumOutgoingTagNameFlowCalibNumTag As New OutgoingTag()
-            Dim maxXXXXXXXXXXXXXXXXXXXXFlowCalib As New Maximum()
-            Dim squareRootXXXXXXXXXXXXXXXXXXXXXXXXXXSqrt As New SquareRoot()
-            Dim multiplyXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXFlow As New Multiply()
+            Dim maxDiffPressure As New Maximum()
+            Dim squareRootDiffPressure As New SquareRoot()
+            Dim multiplyFlow As New Multiply()
             Dim sqrtDPOutgoingTagNameSqrtDPTag As New OutgoingTag()
-            Dim internalConstantNumericXXXXXXXXXXXXXXXXXXX As New InternalConstantNumeric()
-            Dim notEqualXXXXXXXXXXXXXXXXXXXXElCalControl As New NotEqual()
-            Dim flowCalibIncomingTagNameFlowCalibTagXXXXXXXXXX As New IncomingTag()
+            Dim diffPressureFloorConstant As New InternalConstantNumeric()
+            Dim notEqualFlowCalib As New NotEqual()
+            Dim flowCalibIncomingTagNameFlowCalibTag As New IncomingTag()
             Dim enFlowCalibResetOutgoingTagNameEnFlowCalib As New OutgoingTag()
-            Dim internalConstantNumericXXXXXXXXXXXXXXXXXXX1 As New InternalConstantNumeric()
-            Dim andXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXX As New [And]()
-            Dim notEqualXXXXXXXXXXXXXXXXXXXXKFactorCalc As New NotEqual()
+            Dim flowCalibNotEqualConstant As New InternalConstantNumeric()
+            Dim andEnKFactorCalc As New [And]()
+            Dim notEqualSqrtDP As New NotEqual()
             Dim enKFactorCalcOutgoingTagNameEnKFactorCalcTag As New OutgoingTag()
-            Dim sqrtDPIncomingTagNameSqrtDPTagXXXXXXXXXXXXXX As New IncomingTag()
-            Dim internalConstantNumericXXXXXXXXXXXXXXXXXXX2 As New InternalConstantNumeric()
-            Dim equalXXXXXXXXXXXXXXXXXXXKFactorNvi As New Equal()
+            Dim sqrtDPIncomingTagNameSqrtDPTag2 As New IncomingTag()
+            Dim sqrtDPNotEqualConstant As New InternalConstantNumeric()
+            Dim equalKFactorNvi As New Equal()
             Dim kFactorNviOutgoingTagNameKFactorNvi As New OutgoingTag()
             Dim kFactorNumConstantOutgoingTagNameKFactorNumCon As New OutgoingTag()
             Dim simpleConditionalKFactorNumConstant As New SimpleConditionalBlock()
@@ -179,13 +179,13 @@ Namespace Shapes.Blocks.ShortStack
             Dim flowCalibIncomingTagNameFlowCalibTag2 As New IncomingTag()
             Dim kFactorNviIncomingTagNameKFactorNvi As New IncomingTag()
             Dim simpleConditionalFlowCalibResetNumConstant As New SimpleConditionalBlock()
-            Dim flowCalibNumIncomingTagNameFlowCalibNumTagXXX As New IncomingTag()
-            Dim andXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXX1 As New [And]()
+            Dim flowCalibNumIncomingTagNameFlowCalibNumTag As New IncomingTag()
+            Dim andFlowCalibResetNumConstant As New [And]()
             Dim enFlowCalibResetIncomingTagNameEnFlowCalibRese As New IncomingTag()
             Dim flowCalibNumConstantIncomingTagNameFlowCalibNu As New IncomingTag()
             Dim simpleConditionalFlowCalibResetNvi As New SimpleConditionalBlock()
-            Dim flowCalibNumIncomingTagNameFlowCalibNumTagXXX1 As New IncomingTag()
-            Dim andXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXX2 As New [And]()
+            Dim flowCalibNumIncomingTagNameFlowCalibNumTag1 As New IncomingTag()
+            Dim andFlowCalibResetNvi As New [And]()
             Dim enFlowCalibResetIncomingTagNameEnFlowCalibRese1 As New IncomingTag()
             Dim flowCalibNviIncomingTagNameFlowCalibNvi As New IncomingTag()
             Dim kFactorObjectTypeConstant As New InternalConstantNumeric()
@@ -193,30 +193,30 @@ Namespace Shapes.Blocks.ShortStack
             ' AssignObjectTypes reaches the Equal and Between blocks wired to this constant.
             Me.KFactorObjectTypeProperty.AddLinkedProperty(kFactorObjectTypeConstant.ValueProperty)
             Dim kFactorNviConstantEnableKfactorCalc As New InternalConstantNumeric()
-            Dim equalXXXXXXXXXXXXXXXXXXXKFactorConstantEnableKF As New Equal()
+            Dim equalKFactorNumConstant As New Equal()
             Dim kFactorNumConstantConstantEnableKfactorCalc As New InternalConstantNumeric()
-            Dim equalXXXXXXXXXXXXXXXXXXXKFactorValueEnableKFact As New Equal()
+            Dim equalKFactorNumValue As New Equal()
             Dim kFactorNumValueConstantEnableKfactorCalc As New InternalConstantNumeric()
             Dim kFactorNumValueOutgoingTagNameKFactorNumValue1 As New OutgoingTag()
-            Dim equalXXXXXXXXXXXXXXXXXXXXXFlowCalibNvi As New Equal()
+            Dim equalFlowCalibNvi As New Equal()
             Dim flowCalibObjectTypeConstant As New InternalConstantNumeric()
             ' Same link for FlowCalibObjectType. Its constant drives the FlowCalib type tags and
             ' the range check in the reset gate.
             Me.FlowCalibObjectTypeProperty.AddLinkedProperty(flowCalibObjectTypeConstant.ValueProperty)
             Dim flowCalibNviOutgoingTagNameFlowCalibNvi As New OutgoingTag()
             Dim flowCalibNviConstantEnableflowcalib As New InternalConstantNumeric()
-            Dim equalXXXXXXXXXXXXXXXXXXXXFlowCalibNumConstant As New Equal()
+            Dim equalFlowCalibNumConstant As New Equal()
             Dim flowCalibNumConstantOutgoingTagNameFlowCalibNu As New OutgoingTag()
             Dim flowCalibNumConstantConstantEnableflowcalib As New InternalConstantNumeric()
-            Dim equalXXXXXXXXXXXXXXXXXXXXFlowCalibNumValue As New Equal()
+            Dim equalFlowCalibNumValue As New Equal()
             Dim flowCalibNumValueOutgoingTagNameFlowCalibNumVa As New OutgoingTag()
             Dim flowCalibNumValueConstantEnableflowcalib As New InternalConstantNumeric()
             Dim simpleConditionalKFactorNumValue As New SimpleConditionalBlock()
             Dim flowCalibIncomingTagNameFlowCalibTag12 As New IncomingTag()
             Dim sqrtDPIncomingTagNameSqrtDPTag12 As New IncomingTag()
             Dim simpleConditionalFlowCalibResetNumValue As New SimpleConditionalBlock()
-            Dim flowCalibNumIncomingTagNameFlowCalibNumTagXXX2 As New IncomingTag()
-            Dim andXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXX3 As New [And]()
+            Dim flowCalibNumIncomingTagNameFlowCalibNumTag2 As New IncomingTag()
+            Dim andFlowCalibResetNumValue As New [And]()
             Dim enFlowCalibResetIncomingTagNameEnFlowCalibRese2 As New IncomingTag()
             Dim flowCalibNumValueIncomingTagNameFlowCalibNumVa1 As New IncomingTag()
             Dim kFactorIncomingTagNameKFactorTag As New IncomingTag()
@@ -226,18 +226,18 @@ Namespace Shapes.Blocks.ShortStack
             Dim kFactorNumIncomingTagNameKFactorNumTag2 As New IncomingTag()
             Dim kFactorNumIncomingTagNameKFactorNumTag3 As New IncomingTag()
             Dim enFlowCalibResetIncomingTagNameEnFlowCalibRese3 As New IncomingTag()
-            Dim betweenXXXXXXXXXXXXXXXXXXXLimitFlowCalib As New Between()
-            Dim greaterThanXXXXXXXXXXXXXXXXXXXXFlowCalibNumCon As New GreaterThan()
-            Dim flowCalibNumIncomingTagNameFlowCalibNumTagXXX3 As New IncomingTag()
-            Dim constantXXXXXXXXXXXXXXXXXXXXNumericConstant As New InternalConstantNumeric()
-            Dim andXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXX4 As New [And]()
-            Dim betweenXXXXXXXXXXXXXXXXXXXLimitKFactor As New Between()
+            Dim betweenLimitFlowCalib As New Between()
+            Dim greaterThanFlowCalibNum As New GreaterThan()
+            Dim flowCalibNumIncomingTagNameFlowCalibNumTag3 As New IncomingTag()
+            Dim flowCalibNumLimitConstant As New InternalConstantNumeric()
+            Dim andEnFlowCalibReset As New [And]()
+            Dim betweenLimitKFactor As New Between()
             Dim enKFactorCalcIncomingTagNameEnKFactorCalcTag As New IncomingTag()
-            Dim andXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXX5 As New [And]()
-            Dim andXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXX6 As New [And]()
+            Dim andKFactorNvi As New [And]()
+            Dim andKFactorNumConstant As New [And]()
             Dim enKFactorCalcIncomingTagNameEnKFactorCalcTag1 As New IncomingTag()
             Dim kFactorNumConstantIncomingTagNameKFactorNumCon1 As New IncomingTag()
-            Dim andXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXX7 As New [And]()
+            Dim andKFactorNumValue As New [And]()
             Dim enKFactorCalcIncomingTagNameEnKFactorCalcTag2 As New IncomingTag()
             Dim kFactorNumValueIncomingTagNameKFactorNumValue2 As New IncomingTag()
 
@@ -292,30 +292,30 @@ Namespace Shapes.Blocks.ShortStack
             ' reading it uses FlowCalib_Num and must keep that spelling.
             flowCalibNumOutgoingTagNameFlowCalibNumTag.TagName = "FlowCalib_Num"
             flowCalibNumOutgoingTagNameFlowCalibNumTag.Bounds = New Rectangle(180, 180, 96, 12)
-            maxXXXXXXXXXXXXXXXXXXXXFlowCalib.Bounds = New Rectangle(180, 48, 96, 60)
-            squareRootXXXXXXXXXXXXXXXXXXXXXXXXXXSqrt.Bounds = New Rectangle(384, 48, 96, 48)
-            multiplyXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXFlow.Bounds = New Rectangle(732, 48, 96, 60)
+            maxDiffPressure.Bounds = New Rectangle(180, 48, 96, 60)
+            squareRootDiffPressure.Bounds = New Rectangle(384, 48, 96, 48)
+            multiplyFlow.Bounds = New Rectangle(732, 48, 96, 60)
             sqrtDPOutgoingTagNameSqrtDPTag.TagName = "SqrtDP"
             sqrtDPOutgoingTagNameSqrtDPTag.Bounds = New Rectangle(540, 60, 96, 12)
-            internalConstantNumericXXXXXXXXXXXXXXXXXXX.Bounds = New Rectangle(12, 84, 96, 12)
-            notEqualXXXXXXXXXXXXXXXXXXXXElCalControl.Bounds = New Rectangle(180, 564, 120, 60)
-            flowCalibIncomingTagNameFlowCalibTagXXXXXXXXXX.TagName = "FlowCalib"
-            flowCalibIncomingTagNameFlowCalibTagXXXXXXXXXX.Bounds = New Rectangle(12, 588, 96, 12)
+            diffPressureFloorConstant.Bounds = New Rectangle(12, 84, 96, 12)
+            notEqualFlowCalib.Bounds = New Rectangle(180, 564, 120, 60)
+            flowCalibIncomingTagNameFlowCalibTag.TagName = "FlowCalib"
+            flowCalibIncomingTagNameFlowCalibTag.Bounds = New Rectangle(12, 588, 96, 12)
             ' EnFlow_CalibReset is read by the K-factor gate and by all three reset conditionals.
             ' Renaming it here means renaming all four IncomingTags.
             enFlowCalibResetOutgoingTagNameEnFlowCalib.TagName = "EnFlow_CalibReset"
             enFlowCalibResetOutgoingTagNameEnFlowCalib.Bounds = New Rectangle(552, 432, 96, 12)
-            internalConstantNumericXXXXXXXXXXXXXXXXXXX1.Bounds = New Rectangle(12, 600, 96, 12)
-            andXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXX.Bounds = New Rectangle(384, 888, 96, 72)
-            notEqualXXXXXXXXXXXXXXXXXXXXKFactorCalc.Bounds = New Rectangle(180, 900, 120, 60)
+            flowCalibNotEqualConstant.Bounds = New Rectangle(12, 600, 96, 12)
+            andEnKFactorCalc.Bounds = New Rectangle(384, 888, 96, 72)
+            notEqualSqrtDP.Bounds = New Rectangle(180, 900, 120, 60)
             ' EnKFactor_Calc is read by the AND gates of the three K-factor conditionals.
             enKFactorCalcOutgoingTagNameEnKFactorCalcTag.TagName = "EnKFactor_Calc"
             enKFactorCalcOutgoingTagNameEnKFactorCalcTag.Bounds = New Rectangle(552, 912, 96, 12)
-            sqrtDPIncomingTagNameSqrtDPTagXXXXXXXXXXXXXX.TagName = "SqrtDP"
-            sqrtDPIncomingTagNameSqrtDPTagXXXXXXXXXXXXXX.Bounds = New Rectangle(12, 924, 96, 12)
-            internalConstantNumericXXXXXXXXXXXXXXXXXXX2.Bounds = New Rectangle(12, 936, 96, 12)
-            equalXXXXXXXXXXXXXXXXXXXKFactorNvi.Bounds = New Rectangle(180, 636, 120, 60)
-            equalXXXXXXXXXXXXXXXXXXXKFactorNvi.Name = "KFactorNvi"
+            sqrtDPIncomingTagNameSqrtDPTag2.TagName = "SqrtDP"
+            sqrtDPIncomingTagNameSqrtDPTag2.Bounds = New Rectangle(12, 924, 96, 12)
+            sqrtDPNotEqualConstant.Bounds = New Rectangle(12, 936, 96, 12)
+            equalKFactorNvi.Bounds = New Rectangle(180, 636, 120, 60)
+            equalKFactorNvi.Name = "KFactorNvi"
             kFactorNviOutgoingTagNameKFactorNvi.TagName = "KFactorNvi"
             kFactorNviOutgoingTagNameKFactorNvi.Bounds = New Rectangle(372, 660, 96, 12)
             kFactorNumConstantOutgoingTagNameKFactorNumCon.TagName = "KFactorNumConstant"
@@ -350,9 +350,9 @@ Namespace Shapes.Blocks.ShortStack
             simpleConditionalFlowCalibResetNumConstant.PageSize = New System.Drawing.Size(1100, 850)
             simpleConditionalFlowCalibResetNumConstant.Bounds = New Rectangle(348, 1380, 192, 60)
             simpleConditionalFlowCalibResetNumConstant.Name = "FlowCalibResetNumConstant"
-            flowCalibNumIncomingTagNameFlowCalibNumTagXXX.TagName = "FlowCalib_Num"
-            flowCalibNumIncomingTagNameFlowCalibNumTagXXX.Bounds = New Rectangle(180, 1404, 96, 12)
-            andXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXX1.Bounds = New Rectangle(180, 1416, 96, 60)
+            flowCalibNumIncomingTagNameFlowCalibNumTag.TagName = "FlowCalib_Num"
+            flowCalibNumIncomingTagNameFlowCalibNumTag.Bounds = New Rectangle(180, 1404, 96, 12)
+            andFlowCalibResetNumConstant.Bounds = New Rectangle(180, 1416, 96, 60)
             enFlowCalibResetIncomingTagNameEnFlowCalibRese.TagName = "EnFlow_CalibReset"
             enFlowCalibResetIncomingTagNameEnFlowCalibRese.Bounds = New Rectangle(12, 1440, 96, 12)
             flowCalibNumConstantIncomingTagNameFlowCalibNu.TagName = "FlowCalibNumConstant"
@@ -360,9 +360,9 @@ Namespace Shapes.Blocks.ShortStack
             simpleConditionalFlowCalibResetNvi.PageSize = New System.Drawing.Size(1100, 850)
             simpleConditionalFlowCalibResetNvi.Bounds = New Rectangle(348, 1308, 192, 60)
             simpleConditionalFlowCalibResetNvi.Name = "FlowCalibResetNvi"
-            flowCalibNumIncomingTagNameFlowCalibNumTagXXX1.TagName = "FlowCalib_Num"
-            flowCalibNumIncomingTagNameFlowCalibNumTagXXX1.Bounds = New Rectangle(180, 1332, 96, 12)
-            andXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXX2.Bounds = New Rectangle(180, 1344, 96, 60)
+            flowCalibNumIncomingTagNameFlowCalibNumTag1.TagName = "FlowCalib_Num"
+            flowCalibNumIncomingTagNameFlowCalibNumTag1.Bounds = New Rectangle(180, 1332, 96, 12)
+            andFlowCalibResetNvi.Bounds = New Rectangle(180, 1344, 96, 60)
             enFlowCalibResetIncomingTagNameEnFlowCalibRese1.TagName = "EnFlow_CalibReset"
             enFlowCalibResetIncomingTagNameEnFlowCalibRese1.Bounds = New Rectangle(12, 1368, 96, 12)
             flowCalibNviIncomingTagNameFlowCalibNvi.TagName = "FlowCalibNvi"
@@ -379,21 +379,21 @@ Namespace Shapes.Blocks.ShortStack
                 "LinkType=Direct;" & Environment.NewLine &
                 "TargetName=Value;"
             kFactorNviConstantEnableKfactorCalc.Bounds = New Rectangle(12, 672, 96, 12)
-            equalXXXXXXXXXXXXXXXXXXXKFactorConstantEnableKF.Bounds = New Rectangle(180, 696, 120, 60)
-            equalXXXXXXXXXXXXXXXXXXXKFactorConstantEnableKF.Name = "KFactorNumConstant"
+            equalKFactorNumConstant.Bounds = New Rectangle(180, 696, 120, 60)
+            equalKFactorNumConstant.Name = "KFactorNumConstant"
             ' 1.0 selects NumericConstant under the listing in the type constant's description.
             kFactorNumConstantConstantEnableKfactorCalc.SingleValue = 1.0F
             kFactorNumConstantConstantEnableKfactorCalc.Bounds = New Rectangle(12, 732, 96, 12)
-            equalXXXXXXXXXXXXXXXXXXXKFactorValueEnableKFact.Bounds = New Rectangle(180, 756, 120, 60)
-            equalXXXXXXXXXXXXXXXXXXXKFactorValueEnableKFact.Name = "KFactorNumValue"
+            equalKFactorNumValue.Bounds = New Rectangle(180, 756, 120, 60)
+            equalKFactorNumValue.Name = "KFactorNumValue"
             ' 2.0 selects NumericValue. The same constant is the high limit of the KFactor Between
             ' block, so Other, listed as 3, lies above the range.
             kFactorNumValueConstantEnableKfactorCalc.SingleValue = 2.0F
             kFactorNumValueConstantEnableKfactorCalc.Bounds = New Rectangle(12, 792, 96, 12)
             kFactorNumValueOutgoingTagNameKFactorNumValue1.TagName = "KFactorNumValue"
             kFactorNumValueOutgoingTagNameKFactorNumValue1.Bounds = New Rectangle(372, 780, 96, 12)
-            equalXXXXXXXXXXXXXXXXXXXXXFlowCalibNvi.Bounds = New Rectangle(180, 216, 120, 60)
-            equalXXXXXXXXXXXXXXXXXXXXXFlowCalibNvi.Name = "FlowCalibNvi"
+            equalFlowCalibNvi.Bounds = New Rectangle(180, 216, 120, 60)
+            equalFlowCalibNvi.Name = "FlowCalibNvi"
             flowCalibObjectTypeConstant.Bounds = New Rectangle(12, 240, 96, 12)
             flowCalibObjectTypeConstant.Description = "Prop:Name=FlowCalibObjectType;" & Environment.NewLine &
                 "DefaultValue=NetworkVariable;" & Environment.NewLine &
@@ -405,15 +405,15 @@ Namespace Shapes.Blocks.ShortStack
             flowCalibNviOutgoingTagNameFlowCalibNvi.TagName = "FlowCalibNvi"
             flowCalibNviOutgoingTagNameFlowCalibNvi.Bounds = New Rectangle(372, 240, 96, 12)
             flowCalibNviConstantEnableflowcalib.Bounds = New Rectangle(12, 252, 96, 12)
-            equalXXXXXXXXXXXXXXXXXXXXFlowCalibNumConstant.Bounds = New Rectangle(180, 276, 120, 60)
-            equalXXXXXXXXXXXXXXXXXXXXFlowCalibNumConstant.Name = "FlowCalibNumConstant"
+            equalFlowCalibNumConstant.Bounds = New Rectangle(180, 276, 120, 60)
+            equalFlowCalibNumConstant.Name = "FlowCalibNumConstant"
             flowCalibNumConstantOutgoingTagNameFlowCalibNu.TagName = "FlowCalibNumConstant"
             flowCalibNumConstantOutgoingTagNameFlowCalibNu.Bounds = New Rectangle(372, 300, 96, 12)
             ' 1.0 selects NumericConstant for FlowCalib, as for KFactor.
             flowCalibNumConstantConstantEnableflowcalib.SingleValue = 1.0F
             flowCalibNumConstantConstantEnableflowcalib.Bounds = New Rectangle(12, 312, 96, 12)
-            equalXXXXXXXXXXXXXXXXXXXXFlowCalibNumValue.Bounds = New Rectangle(180, 336, 120, 60)
-            equalXXXXXXXXXXXXXXXXXXXXFlowCalibNumValue.Name = "FlowCalibNumValue"
+            equalFlowCalibNumValue.Bounds = New Rectangle(180, 336, 120, 60)
+            equalFlowCalibNumValue.Name = "FlowCalibNumValue"
             flowCalibNumValueOutgoingTagNameFlowCalibNumVa.TagName = "FlowCalibNumValue"
             flowCalibNumValueOutgoingTagNameFlowCalibNumVa.Bounds = New Rectangle(372, 360, 96, 12)
             ' 2.0 selects NumericValue and is also the high limit of the FlowCalib Between block,
@@ -430,9 +430,9 @@ Namespace Shapes.Blocks.ShortStack
             simpleConditionalFlowCalibResetNumValue.PageSize = New System.Drawing.Size(1100, 850)
             simpleConditionalFlowCalibResetNumValue.Bounds = New Rectangle(348, 1452, 192, 60)
             simpleConditionalFlowCalibResetNumValue.Name = "FlowCalibResetNumValue"
-            flowCalibNumIncomingTagNameFlowCalibNumTagXXX2.TagName = "FlowCalib_Num"
-            flowCalibNumIncomingTagNameFlowCalibNumTagXXX2.Bounds = New Rectangle(180, 1476, 96, 12)
-            andXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXX3.Bounds = New Rectangle(180, 1488, 96, 60)
+            flowCalibNumIncomingTagNameFlowCalibNumTag2.TagName = "FlowCalib_Num"
+            flowCalibNumIncomingTagNameFlowCalibNumTag2.Bounds = New Rectangle(180, 1476, 96, 12)
+            andFlowCalibResetNumValue.Bounds = New Rectangle(180, 1488, 96, 60)
             enFlowCalibResetIncomingTagNameEnFlowCalibRese2.TagName = "EnFlow_CalibReset"
             enFlowCalibResetIncomingTagNameEnFlowCalibRese2.Bounds = New Rectangle(12, 1512, 96, 12)
             flowCalibNumValueIncomingTagNameFlowCalibNumVa1.TagName = "FlowCalibNumValue"
@@ -451,24 +451,24 @@ Namespace Shapes.Blocks.ShortStack
             kFactorNumIncomingTagNameKFactorNumTag3.Bounds = New Rectangle(180, 1128, 96, 12)
             enFlowCalibResetIncomingTagNameEnFlowCalibRese3.TagName = "EnFlow_CalibReset"
             enFlowCalibResetIncomingTagNameEnFlowCalibRese3.Bounds = New Rectangle(204, 960, 96, 12)
-            betweenXXXXXXXXXXXXXXXXXXXLimitFlowCalib.PageSize = New System.Drawing.Size(1100, 850)
-            betweenXXXXXXXXXXXXXXXXXXXLimitFlowCalib.Bounds = New Rectangle(180, 408, 120, 72)
-            greaterThanXXXXXXXXXXXXXXXXXXXXFlowCalibNumCon.Bounds = New Rectangle(180, 492, 120, 60)
-            flowCalibNumIncomingTagNameFlowCalibNumTagXXX3.TagName = "FlowCalib_Num"
-            flowCalibNumIncomingTagNameFlowCalibNumTagXXX3.Bounds = New Rectangle(12, 516, 96, 12)
-            constantXXXXXXXXXXXXXXXXXXXXNumericConstant.Bounds = New Rectangle(12, 528, 96, 12)
-            andXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXX4.Bounds = New Rectangle(384, 408, 96, 72)
-            betweenXXXXXXXXXXXXXXXXXXXLimitKFactor.PageSize = New System.Drawing.Size(1100, 850)
-            betweenXXXXXXXXXXXXXXXXXXXLimitKFactor.Bounds = New Rectangle(180, 816, 120, 72)
+            betweenLimitFlowCalib.PageSize = New System.Drawing.Size(1100, 850)
+            betweenLimitFlowCalib.Bounds = New Rectangle(180, 408, 120, 72)
+            greaterThanFlowCalibNum.Bounds = New Rectangle(180, 492, 120, 60)
+            flowCalibNumIncomingTagNameFlowCalibNumTag3.TagName = "FlowCalib_Num"
+            flowCalibNumIncomingTagNameFlowCalibNumTag3.Bounds = New Rectangle(12, 516, 96, 12)
+            flowCalibNumLimitConstant.Bounds = New Rectangle(12, 528, 96, 12)
+            andEnFlowCalibReset.Bounds = New Rectangle(384, 408, 96, 72)
+            betweenLimitKFactor.PageSize = New System.Drawing.Size(1100, 850)
+            betweenLimitKFactor.Bounds = New Rectangle(180, 816, 120, 72)
             enKFactorCalcIncomingTagNameEnKFactorCalcTag.TagName = "EnKFactor_Calc"
             enKFactorCalcIncomingTagNameEnKFactorCalcTag.Bounds = New Rectangle(12, 1068, 96, 12)
-            andXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXX5.Bounds = New Rectangle(180, 1044, 96, 60)
-            andXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXX6.Bounds = New Rectangle(180, 1140, 96, 60)
+            andKFactorNvi.Bounds = New Rectangle(180, 1044, 96, 60)
+            andKFactorNumConstant.Bounds = New Rectangle(180, 1140, 96, 60)
             enKFactorCalcIncomingTagNameEnKFactorCalcTag1.TagName = "EnKFactor_Calc"
             enKFactorCalcIncomingTagNameEnKFactorCalcTag1.Bounds = New Rectangle(12, 1164, 96, 12)
             kFactorNumConstantIncomingTagNameKFactorNumCon1.TagName = "KFactorNumConstant"
             kFactorNumConstantIncomingTagNameKFactorNumCon1.Bounds = New Rectangle(12, 1176, 96, 12)
-            andXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXX7.Bounds = New Rectangle(180, 1248, 96, 60)
+            andKFactorNumValue.Bounds = New Rectangle(180, 1248, 96, 60)
             enKFactorCalcIncomingTagNameEnKFactorCalcTag2.TagName = "EnKFactor_Calc"
             enKFactorCalcIncomingTagNameEnKFactorCalcTag2.Bounds = New Rectangle(12, 1272, 96, 12)
             kFactorNumValueIncomingTagNameKFactorNumValue2.TagName = "KFactorNumValue"
@@ -478,21 +478,21 @@ Namespace Shapes.Blocks.ShortStack
             '////////////////////////////////////////////
             Me.Shapes.Add(flowCalibOutgoingTagNameFlowCalibTag)
             Me.Shapes.Add(flowCalibNumOutgoingTagNameFlowCalibNumTag)
-            Me.Shapes.Add(maxXXXXXXXXXXXXXXXXXXXXFlowCalib)
-            Me.Shapes.Add(squareRootXXXXXXXXXXXXXXXXXXXXXXXXXXSqrt)
-            Me.Shapes.Add(multiplyXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXFlow)
+            Me.Shapes.Add(maxDiffPressure)
+            Me.Shapes.Add(squareRootDiffPressure)
+            Me.Shapes.Add(multiplyFlow)
             Me.Shapes.Add(sqrtDPOutgoingTagNameSqrtDPTag)
-            Me.Shapes.Add(internalConstantNumericXXXXXXXXXXXXXXXXXXX)
-            Me.Shapes.Add(notEqualXXXXXXXXXXXXXXXXXXXXElCalControl)
-            Me.Shapes.Add(flowCalibIncomingTagNameFlowCalibTagXXXXXXXXXX)
+            Me.Shapes.Add(diffPressureFloorConstant)
+            Me.Shapes.Add(notEqualFlowCalib)
+            Me.Shapes.Add(flowCalibIncomingTagNameFlowCalibTag)
             Me.Shapes.Add(enFlowCalibResetOutgoingTagNameEnFlowCalib)
-            Me.Shapes.Add(internalConstantNumericXXXXXXXXXXXXXXXXXXX1)
-            Me.Shapes.Add(andXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXX)
-            Me.Shapes.Add(notEqualXXXXXXXXXXXXXXXXXXXXKFactorCalc)
+            Me.Shapes.Add(flowCalibNotEqualConstant)
+            Me.Shapes.Add(andEnKFactorCalc)
+            Me.Shapes.Add(notEqualSqrtDP)
             Me.Shapes.Add(enKFactorCalcOutgoingTagNameEnKFactorCalcTag)
-            Me.Shapes.Add(sqrtDPIncomingTagNameSqrtDPTagXXXXXXXXXXXXXX)
-            Me.Shapes.Add(internalConstantNumericXXXXXXXXXXXXXXXXXXX2)
-            Me.Shapes.Add(equalXXXXXXXXXXXXXXXXXXXKFactorNvi)
+            Me.Shapes.Add(sqrtDPIncomingTagNameSqrtDPTag2)
+            Me.Shapes.Add(sqrtDPNotEqualConstant)
+            Me.Shapes.Add(equalKFactorNvi)
             Me.Shapes.Add(kFactorNviOutgoingTagNameKFactorNvi)
             Me.Shapes.Add(kFactorNumConstantOutgoingTagNameKFactorNumCon)
             Me.Shapes.Add(simpleConditionalKFactorNumConstant)
@@ -504,38 +504,38 @@ Namespace Shapes.Blocks.ShortStack
             Me.Shapes.Add(flowCalibIncomingTagNameFlowCalibTag2)
             Me.Shapes.Add(kFactorNviIncomingTagNameKFactorNvi)
             Me.Shapes.Add(simpleConditionalFlowCalibResetNumConstant)
-            Me.Shapes.Add(flowCalibNumIncomingTagNameFlowCalibNumTagXXX)
-            Me.Shapes.Add(andXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXX1)
+            Me.Shapes.Add(flowCalibNumIncomingTagNameFlowCalibNumTag)
+            Me.Shapes.Add(andFlowCalibResetNumConstant)
             Me.Shapes.Add(enFlowCalibResetIncomingTagNameEnFlowCalibRese)
             Me.Shapes.Add(flowCalibNumConstantIncomingTagNameFlowCalibNu)
             Me.Shapes.Add(simpleConditionalFlowCalibResetNvi)
-            Me.Shapes.Add(flowCalibNumIncomingTagNameFlowCalibNumTagXXX1)
-            Me.Shapes.Add(andXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXX2)
+            Me.Shapes.Add(flowCalibNumIncomingTagNameFlowCalibNumTag1)
+            Me.Shapes.Add(andFlowCalibResetNvi)
             Me.Shapes.Add(enFlowCalibResetIncomingTagNameEnFlowCalibRese1)
             Me.Shapes.Add(flowCalibNviIncomingTagNameFlowCalibNvi)
             Me.Shapes.Add(kFactorObjectTypeConstant)
             Me.Shapes.Add(kFactorNviConstantEnableKfactorCalc)
-            Me.Shapes.Add(equalXXXXXXXXXXXXXXXXXXXKFactorConstantEnableKF)
+            Me.Shapes.Add(equalKFactorNumConstant)
             Me.Shapes.Add(kFactorNumConstantConstantEnableKfactorCalc)
-            Me.Shapes.Add(equalXXXXXXXXXXXXXXXXXXXKFactorValueEnableKFact)
+            Me.Shapes.Add(equalKFactorNumValue)
             Me.Shapes.Add(kFactorNumValueConstantEnableKfactorCalc)
             Me.Shapes.Add(kFactorNumValueOutgoingTagNameKFactorNumValue1)
-            Me.Shapes.Add(equalXXXXXXXXXXXXXXXXXXXXXFlowCalibNvi)
+            Me.Shapes.Add(equalFlowCalibNvi)
             Me.Shapes.Add(flowCalibObjectTypeConstant)
             Me.Shapes.Add(flowCalibNviOutgoingTagNameFlowCalibNvi)
             Me.Shapes.Add(flowCalibNviConstantEnableflowcalib)
-            Me.Shapes.Add(equalXXXXXXXXXXXXXXXXXXXXFlowCalibNumConstant)
+            Me.Shapes.Add(equalFlowCalibNumConstant)
             Me.Shapes.Add(flowCalibNumConstantOutgoingTagNameFlowCalibNu)
             Me.Shapes.Add(flowCalibNumConstantConstantEnableflowcalib)
-            Me.Shapes.Add(equalXXXXXXXXXXXXXXXXXXXXFlowCalibNumValue)
+            Me.Shapes.Add(equalFlowCalibNumValue)
             Me.Shapes.Add(flowCalibNumValueOutgoingTagNameFlowCalibNumVa)
             Me.Shapes.Add(flowCalibNumValueConstantEnableflowcalib)
             Me.Shapes.Add(simpleConditionalKFactorNumValue)
             Me.Shapes.Add(flowCalibIncomingTagNameFlowCalibTag12)
             Me.Shapes.Add(sqrtDPIncomingTagNameSqrtDPTag12)
             Me.Shapes.Add(simpleConditionalFlowCalibResetNumValue)
-            Me.Shapes.Add(flowCalibNumIncomingTagNameFlowCalibNumTagXXX2)
-            Me.Shapes.Add(andXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXX3)
+            Me.Shapes.Add(flowCalibNumIncomingTagNameFlowCalibNumTag2)
+            Me.Shapes.Add(andFlowCalibResetNumValue)
             Me.Shapes.Add(enFlowCalibResetIncomingTagNameEnFlowCalibRese2)
             Me.Shapes.Add(flowCalibNumValueIncomingTagNameFlowCalibNumVa1)
             Me.Shapes.Add(kFactorIncomingTagNameKFactorTag)
@@ -545,102 +545,102 @@ Namespace Shapes.Blocks.ShortStack
             Me.Shapes.Add(kFactorNumIncomingTagNameKFactorNumTag2)
             Me.Shapes.Add(kFactorNumIncomingTagNameKFactorNumTag3)
             Me.Shapes.Add(enFlowCalibResetIncomingTagNameEnFlowCalibRese3)
-            Me.Shapes.Add(betweenXXXXXXXXXXXXXXXXXXXLimitFlowCalib)
-            Me.Shapes.Add(greaterThanXXXXXXXXXXXXXXXXXXXXFlowCalibNumCon)
-            Me.Shapes.Add(flowCalibNumIncomingTagNameFlowCalibNumTagXXX3)
-            Me.Shapes.Add(constantXXXXXXXXXXXXXXXXXXXXNumericConstant)
-            Me.Shapes.Add(andXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXX4)
-            Me.Shapes.Add(betweenXXXXXXXXXXXXXXXXXXXLimitKFactor)
+            Me.Shapes.Add(betweenLimitFlowCalib)
+            Me.Shapes.Add(greaterThanFlowCalibNum)
+            Me.Shapes.Add(flowCalibNumIncomingTagNameFlowCalibNumTag3)
+            Me.Shapes.Add(flowCalibNumLimitConstant)
+            Me.Shapes.Add(andEnFlowCalibReset)
+            Me.Shapes.Add(betweenLimitKFactor)
             Me.Shapes.Add(enKFactorCalcIncomingTagNameEnKFactorCalcTag)
-            Me.Shapes.Add(andXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXX5)
-            Me.Shapes.Add(andXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXX6)
+            Me.Shapes.Add(andKFactorNvi)
+            Me.Shapes.Add(andKFactorNumConstant)
             Me.Shapes.Add(enKFactorCalcIncomingTagNameEnKFactorCalcTag1)
             Me.Shapes.Add(kFactorNumConstantIncomingTagNameKFactorNumCon1)
-            Me.Shapes.Add(andXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXX7)
+            Me.Shapes.Add(andKFactorNumValue)
             Me.Shapes.Add(enKFactorCalcIncomingTagNameEnKFactorCalcTag2)
             Me.Shapes.Add(kFactorNumValueIncomingTagNameKFactorNumValue2)
 
             ' links between the blocks
             '////////////////////////////////////////////
-            Block.CreateLink(maxXXXXXXXXXXXXXXXXXXXXFlowCalib.OutputPorts("Output"), squareRootXXXXXXXXXXXXXXXXXXXXXXXXXXSqrt.InputPorts("Input"))
+            Block.CreateLink(maxDiffPressure.OutputPorts("Output"), squareRootDiffPressure.InputPorts("Input"))
             ' Flow = sqrt(max(DiffPressure, floor)) × KFactor. For example, DiffPressure 400 and
             ' KFactor 2.5 give a square root of 20 and a Flow of 50, provided 400 is above the
             ' floor constant.
-            Block.CreateLink(squareRootXXXXXXXXXXXXXXXXXXXXXXXXXXSqrt.OutputPorts("Output"), multiplyXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXFlow.InputPorts("Input1"))
+            Block.CreateLink(squareRootDiffPressure.OutputPorts("Output"), multiplyFlow.InputPorts("Input1"))
             ' The same square root is published as SqrtDP for the K-factor recalculations and for
             ' their guard.
-            Block.CreateLink(squareRootXXXXXXXXXXXXXXXXXXXXXXXXXXSqrt.OutputPorts("Output"), sqrtDPOutgoingTagNameSqrtDPTag.InputPorts("Input"))
-            Block.CreateLink(multiplyXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXFlow.OutputPorts("Output"), Me.OutputPorts("Flow"))
+            Block.CreateLink(squareRootDiffPressure.OutputPorts("Output"), sqrtDPOutgoingTagNameSqrtDPTag.InputPorts("Input"))
+            Block.CreateLink(multiplyFlow.OutputPorts("Output"), Me.OutputPorts("Flow"))
             ' The constant on Input2 of the Max block sets a floor under the pressure, so a
             ' pressure below it is raised to the floor before the square root.
-            Block.CreateLink(internalConstantNumericXXXXXXXXXXXXXXXXXXX.OutputPorts("Output"), maxXXXXXXXXXXXXXXXXXXXXFlowCalib.InputPorts("Input2"))
+            Block.CreateLink(diffPressureFloorConstant.OutputPorts("Output"), maxDiffPressure.InputPorts("Input2"))
             ' EnFlow_CalibReset = (FlowCalib type within the Between limits) AND (FlowCalib_Num
             ' above a constant) AND (FlowCalib not equal to a constant). All three must hold
             ' before anything is written back to a FlowCalib object.
-            Block.CreateLink(notEqualXXXXXXXXXXXXXXXXXXXXElCalControl.OutputPorts("Output"), andXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXX4.InputPorts("Input3"))
-            Block.CreateLink(flowCalibIncomingTagNameFlowCalibTagXXXXXXXXXX.OutputPorts("Output"), notEqualXXXXXXXXXXXXXXXXXXXXElCalControl.InputPorts("Input1"))
-            Block.CreateLink(internalConstantNumericXXXXXXXXXXXXXXXXXXX1.OutputPorts("Output"), notEqualXXXXXXXXXXXXXXXXXXXXElCalControl.InputPorts("Input2"))
+            Block.CreateLink(notEqualFlowCalib.OutputPorts("Output"), andEnFlowCalibReset.InputPorts("Input3"))
+            Block.CreateLink(flowCalibIncomingTagNameFlowCalibTag.OutputPorts("Output"), notEqualFlowCalib.InputPorts("Input1"))
+            Block.CreateLink(flowCalibNotEqualConstant.OutputPorts("Output"), notEqualFlowCalib.InputPorts("Input2"))
             ' EnKFactor_Calc = (KFactor type within the Between limits) AND (SqrtDP not equal to a
             ' constant) AND EnFlow_CalibReset. Every recalculation divides by SqrtDP, and the
             ' NotEqual check keeps them from running at the SqrtDP value held by that constant.
-            Block.CreateLink(andXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXX.OutputPorts("Output"), enKFactorCalcOutgoingTagNameEnKFactorCalcTag.InputPorts("Input"))
-            Block.CreateLink(notEqualXXXXXXXXXXXXXXXXXXXXKFactorCalc.OutputPorts("Output"), andXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXX.InputPorts("Input2"))
-            Block.CreateLink(sqrtDPIncomingTagNameSqrtDPTagXXXXXXXXXXXXXX.OutputPorts("Output"), notEqualXXXXXXXXXXXXXXXXXXXXKFactorCalc.InputPorts("Input1"))
-            Block.CreateLink(internalConstantNumericXXXXXXXXXXXXXXXXXXX2.OutputPorts("Output"), notEqualXXXXXXXXXXXXXXXXXXXXKFactorCalc.InputPorts("Input2"))
-            Block.CreateLink(equalXXXXXXXXXXXXXXXXXXXKFactorNvi.OutputPorts("Output"), kFactorNviOutgoingTagNameKFactorNvi.InputPorts("Input"))
+            Block.CreateLink(andEnKFactorCalc.OutputPorts("Output"), enKFactorCalcOutgoingTagNameEnKFactorCalcTag.InputPorts("Input"))
+            Block.CreateLink(notEqualSqrtDP.OutputPorts("Output"), andEnKFactorCalc.InputPorts("Input2"))
+            Block.CreateLink(sqrtDPIncomingTagNameSqrtDPTag2.OutputPorts("Output"), notEqualSqrtDP.InputPorts("Input1"))
+            Block.CreateLink(sqrtDPNotEqualConstant.OutputPorts("Output"), notEqualSqrtDP.InputPorts("Input2"))
+            Block.CreateLink(equalKFactorNvi.OutputPorts("Output"), kFactorNviOutgoingTagNameKFactorNvi.InputPorts("Input"))
             Block.CreateLink(flowCalibIncomingTagNameFlowCalibTag1.OutputPorts("Output"), simpleConditionalKFactorNumConstant.InputPorts("FlowCalib"))
             Block.CreateLink(sqrtDPIncomingTagNameSqrtDPTag.OutputPorts("Output"), simpleConditionalKFactorNumConstant.InputPorts("SqrtDP"))
             Block.CreateLink(sqrtDPIncomingTagNameSqrtDPTag1.OutputPorts("Output"), simpleConditionalKFactorNvi.InputPorts("SqrtDP"))
             Block.CreateLink(flowCalibIncomingTagNameFlowCalibTag2.OutputPorts("Output"), simpleConditionalKFactorNvi.InputPorts("FlowCalib"))
-            Block.CreateLink(kFactorNviIncomingTagNameKFactorNvi.OutputPorts("Output"), andXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXX5.InputPorts("Input2"))
-            Block.CreateLink(flowCalibNumIncomingTagNameFlowCalibNumTagXXX.OutputPorts("Output"), simpleConditionalFlowCalibResetNumConstant.InputPorts("FlowCalibNum"))
+            Block.CreateLink(kFactorNviIncomingTagNameKFactorNvi.OutputPorts("Output"), andKFactorNvi.InputPorts("Input2"))
+            Block.CreateLink(flowCalibNumIncomingTagNameFlowCalibNumTag.OutputPorts("Output"), simpleConditionalFlowCalibResetNumConstant.InputPorts("FlowCalibNum"))
             ' Each reset conditional runs only when EnFlow_CalibReset and its own FlowCalib type
             ' tag are both true.
-            Block.CreateLink(andXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXX1.OutputPorts("Output"), simpleConditionalFlowCalibResetNumConstant.InputPorts("Enabled"))
-            Block.CreateLink(enFlowCalibResetIncomingTagNameEnFlowCalibRese.OutputPorts("Output"), andXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXX1.InputPorts("Input1"))
-            Block.CreateLink(flowCalibNumConstantIncomingTagNameFlowCalibNu.OutputPorts("Output"), andXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXX1.InputPorts("Input2"))
-            Block.CreateLink(flowCalibNumIncomingTagNameFlowCalibNumTagXXX1.OutputPorts("Output"), simpleConditionalFlowCalibResetNvi.InputPorts("FlowCalibNum"))
-            Block.CreateLink(andXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXX2.OutputPorts("Output"), simpleConditionalFlowCalibResetNvi.InputPorts("Enabled"))
-            Block.CreateLink(enFlowCalibResetIncomingTagNameEnFlowCalibRese1.OutputPorts("Output"), andXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXX2.InputPorts("Input1"))
-            Block.CreateLink(flowCalibNviIncomingTagNameFlowCalibNvi.OutputPorts("Output"), andXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXX2.InputPorts("Input2"))
+            Block.CreateLink(andFlowCalibResetNumConstant.OutputPorts("Output"), simpleConditionalFlowCalibResetNumConstant.InputPorts("Enabled"))
+            Block.CreateLink(enFlowCalibResetIncomingTagNameEnFlowCalibRese.OutputPorts("Output"), andFlowCalibResetNumConstant.InputPorts("Input1"))
+            Block.CreateLink(flowCalibNumConstantIncomingTagNameFlowCalibNu.OutputPorts("Output"), andFlowCalibResetNumConstant.InputPorts("Input2"))
+            Block.CreateLink(flowCalibNumIncomingTagNameFlowCalibNumTag1.OutputPorts("Output"), simpleConditionalFlowCalibResetNvi.InputPorts("FlowCalibNum"))
+            Block.CreateLink(andFlowCalibResetNvi.OutputPorts("Output"), simpleConditionalFlowCalibResetNvi.InputPorts("Enabled"))
+            Block.CreateLink(enFlowCalibResetIncomingTagNameEnFlowCalibRese1.OutputPorts("Output"), andFlowCalibResetNvi.InputPorts("Input1"))
+            Block.CreateLink(flowCalibNviIncomingTagNameFlowCalibNvi.OutputPorts("Output"), andFlowCalibResetNvi.InputPorts("Input2"))
             ' The KFactor type constant feeds three Equal tests, against the NetworkVariable,
             ' NumericConstant and NumericValue constants, and also feeds the Between range. Each
             ' Equal result is published as a tag that enables the matching K-factor conditional.
-            Block.CreateLink(kFactorObjectTypeConstant.OutputPorts("Output"), equalXXXXXXXXXXXXXXXXXXXKFactorNvi.InputPorts("Input1"))
-            Block.CreateLink(kFactorObjectTypeConstant.OutputPorts("Output"), equalXXXXXXXXXXXXXXXXXXXKFactorConstantEnableKF.InputPorts("Input1"))
-            Block.CreateLink(kFactorObjectTypeConstant.OutputPorts("Output"), equalXXXXXXXXXXXXXXXXXXXKFactorValueEnableKFact.InputPorts("Input1"))
-            Block.CreateLink(kFactorObjectTypeConstant.OutputPorts("Output"), betweenXXXXXXXXXXXXXXXXXXXLimitKFactor.InputPorts("Input"))
-            Block.CreateLink(kFactorNviConstantEnableKfactorCalc.OutputPorts("Output"), equalXXXXXXXXXXXXXXXXXXXKFactorNvi.InputPorts("Input2"))
+            Block.CreateLink(kFactorObjectTypeConstant.OutputPorts("Output"), equalKFactorNvi.InputPorts("Input1"))
+            Block.CreateLink(kFactorObjectTypeConstant.OutputPorts("Output"), equalKFactorNumConstant.InputPorts("Input1"))
+            Block.CreateLink(kFactorObjectTypeConstant.OutputPorts("Output"), equalKFactorNumValue.InputPorts("Input1"))
+            Block.CreateLink(kFactorObjectTypeConstant.OutputPorts("Output"), betweenLimitKFactor.InputPorts("Input"))
+            Block.CreateLink(kFactorNviConstantEnableKfactorCalc.OutputPorts("Output"), equalKFactorNvi.InputPorts("Input2"))
             ' The NetworkVariable constant is the Between low limit and the 2.0 constant is its
             ' high limit. The range runs from the NetworkVariable type up to NumericValue and
             ' leaves out Other.
-            Block.CreateLink(kFactorNviConstantEnableKfactorCalc.OutputPorts("Output"), betweenXXXXXXXXXXXXXXXXXXXLimitKFactor.InputPorts("LowLimit"))
-            Block.CreateLink(equalXXXXXXXXXXXXXXXXXXXKFactorConstantEnableKF.OutputPorts("Output"), kFactorNumConstantOutgoingTagNameKFactorNumCon.InputPorts("Input"))
-            Block.CreateLink(kFactorNumConstantConstantEnableKfactorCalc.OutputPorts("Output"), equalXXXXXXXXXXXXXXXXXXXKFactorConstantEnableKF.InputPorts("Input2"))
-            Block.CreateLink(equalXXXXXXXXXXXXXXXXXXXKFactorValueEnableKFact.OutputPorts("Output"), kFactorNumValueOutgoingTagNameKFactorNumValue1.InputPorts("Input"))
-            Block.CreateLink(kFactorNumValueConstantEnableKfactorCalc.OutputPorts("Output"), equalXXXXXXXXXXXXXXXXXXXKFactorValueEnableKFact.InputPorts("Input2"))
-            Block.CreateLink(kFactorNumValueConstantEnableKfactorCalc.OutputPorts("Output"), betweenXXXXXXXXXXXXXXXXXXXLimitKFactor.InputPorts("HighLimit"))
-            Block.CreateLink(equalXXXXXXXXXXXXXXXXXXXXXFlowCalibNvi.OutputPorts("Output"), flowCalibNviOutgoingTagNameFlowCalibNvi.InputPorts("Input"))
+            Block.CreateLink(kFactorNviConstantEnableKfactorCalc.OutputPorts("Output"), betweenLimitKFactor.InputPorts("LowLimit"))
+            Block.CreateLink(equalKFactorNumConstant.OutputPorts("Output"), kFactorNumConstantOutgoingTagNameKFactorNumCon.InputPorts("Input"))
+            Block.CreateLink(kFactorNumConstantConstantEnableKfactorCalc.OutputPorts("Output"), equalKFactorNumConstant.InputPorts("Input2"))
+            Block.CreateLink(equalKFactorNumValue.OutputPorts("Output"), kFactorNumValueOutgoingTagNameKFactorNumValue1.InputPorts("Input"))
+            Block.CreateLink(kFactorNumValueConstantEnableKfactorCalc.OutputPorts("Output"), equalKFactorNumValue.InputPorts("Input2"))
+            Block.CreateLink(kFactorNumValueConstantEnableKfactorCalc.OutputPorts("Output"), betweenLimitKFactor.InputPorts("HighLimit"))
+            Block.CreateLink(equalFlowCalibNvi.OutputPorts("Output"), flowCalibNviOutgoingTagNameFlowCalibNvi.InputPorts("Input"))
             ' The FlowCalib type follows the same pattern. It feeds three Equal tests whose tags
             ' enable the matching reset conditional, and a Between range that is part of the reset
             ' gate.
-            Block.CreateLink(flowCalibObjectTypeConstant.OutputPorts("Output"), equalXXXXXXXXXXXXXXXXXXXXXFlowCalibNvi.InputPorts("Input1"))
-            Block.CreateLink(flowCalibObjectTypeConstant.OutputPorts("Output"), equalXXXXXXXXXXXXXXXXXXXXFlowCalibNumConstant.InputPorts("Input1"))
-            Block.CreateLink(flowCalibObjectTypeConstant.OutputPorts("Output"), equalXXXXXXXXXXXXXXXXXXXXFlowCalibNumValue.InputPorts("Input1"))
-            Block.CreateLink(flowCalibObjectTypeConstant.OutputPorts("Output"), betweenXXXXXXXXXXXXXXXXXXXLimitFlowCalib.InputPorts("Input"))
-            Block.CreateLink(flowCalibNviConstantEnableflowcalib.OutputPorts("Output"), equalXXXXXXXXXXXXXXXXXXXXXFlowCalibNvi.InputPorts("Input2"))
-            Block.CreateLink(flowCalibNviConstantEnableflowcalib.OutputPorts("Output"), betweenXXXXXXXXXXXXXXXXXXXLimitFlowCalib.InputPorts("LowLimit"))
-            Block.CreateLink(equalXXXXXXXXXXXXXXXXXXXXFlowCalibNumConstant.OutputPorts("Output"), flowCalibNumConstantOutgoingTagNameFlowCalibNu.InputPorts("Input"))
-            Block.CreateLink(flowCalibNumConstantConstantEnableflowcalib.OutputPorts("Output"), equalXXXXXXXXXXXXXXXXXXXXFlowCalibNumConstant.InputPorts("Input2"))
-            Block.CreateLink(equalXXXXXXXXXXXXXXXXXXXXFlowCalibNumValue.OutputPorts("Output"), flowCalibNumValueOutgoingTagNameFlowCalibNumVa.InputPorts("Input"))
-            Block.CreateLink(flowCalibNumValueConstantEnableflowcalib.OutputPorts("Output"), equalXXXXXXXXXXXXXXXXXXXXFlowCalibNumValue.InputPorts("Input2"))
-            Block.CreateLink(flowCalibNumValueConstantEnableflowcalib.OutputPorts("Output"), betweenXXXXXXXXXXXXXXXXXXXLimitFlowCalib.InputPorts("HighLimit"))
+            Block.CreateLink(flowCalibObjectTypeConstant.OutputPorts("Output"), equalFlowCalibNvi.InputPorts("Input1"))
+            Block.CreateLink(flowCalibObjectTypeConstant.OutputPorts("Output"), equalFlowCalibNumConstant.InputPorts("Input1"))
+            Block.CreateLink(flowCalibObjectTypeConstant.OutputPorts("Output"), equalFlowCalibNumValue.InputPorts("Input1"))
+            Block.CreateLink(flowCalibObjectTypeConstant.OutputPorts("Output"), betweenLimitFlowCalib.InputPorts("Input"))
+            Block.CreateLink(flowCalibNviConstantEnableflowcalib.OutputPorts("Output"), equalFlowCalibNvi.InputPorts("Input2"))
+            Block.CreateLink(flowCalibNviConstantEnableflowcalib.OutputPorts("Output"), betweenLimitFlowCalib.InputPorts("LowLimit"))
+            Block.CreateLink(equalFlowCalibNumConstant.OutputPorts("Output"), flowCalibNumConstantOutgoingTagNameFlowCalibNu.InputPorts("Input"))
+            Block.CreateLink(flowCalibNumConstantConstantEnableflowcalib.OutputPorts("Output"), equalFlowCalibNumConstant.InputPorts("Input2"))
+            Block.CreateLink(equalFlowCalibNumValue.OutputPorts("Output"), flowCalibNumValueOutgoingTagNameFlowCalibNumVa.InputPorts("Input"))
+            Block.CreateLink(flowCalibNumValueConstantEnableflowcalib.OutputPorts("Output"), equalFlowCalibNumValue.InputPorts("Input2"))
+            Block.CreateLink(flowCalibNumValueConstantEnableflowcalib.OutputPorts("Output"), betweenLimitFlowCalib.InputPorts("HighLimit"))
             Block.CreateLink(flowCalibIncomingTagNameFlowCalibTag12.OutputPorts("Output"), simpleConditionalKFactorNumValue.InputPorts("FlowCalib"))
             Block.CreateLink(sqrtDPIncomingTagNameSqrtDPTag12.OutputPorts("Output"), simpleConditionalKFactorNumValue.InputPorts("SqrtDP"))
-            Block.CreateLink(flowCalibNumIncomingTagNameFlowCalibNumTagXXX2.OutputPorts("Output"), simpleConditionalFlowCalibResetNumValue.InputPorts("FlowCalibNum"))
-            Block.CreateLink(andXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXX3.OutputPorts("Output"), simpleConditionalFlowCalibResetNumValue.InputPorts("Enabled"))
-            Block.CreateLink(enFlowCalibResetIncomingTagNameEnFlowCalibRese2.OutputPorts("Output"), andXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXX3.InputPorts("Input1"))
-            Block.CreateLink(flowCalibNumValueIncomingTagNameFlowCalibNumVa1.OutputPorts("Output"), andXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXX3.InputPorts("Input2"))
+            Block.CreateLink(flowCalibNumIncomingTagNameFlowCalibNumTag2.OutputPorts("Output"), simpleConditionalFlowCalibResetNumValue.InputPorts("FlowCalibNum"))
+            Block.CreateLink(andFlowCalibResetNumValue.OutputPorts("Output"), simpleConditionalFlowCalibResetNumValue.InputPorts("Enabled"))
+            Block.CreateLink(enFlowCalibResetIncomingTagNameEnFlowCalibRese2.OutputPorts("Output"), andFlowCalibResetNumValue.InputPorts("Input1"))
+            Block.CreateLink(flowCalibNumValueIncomingTagNameFlowCalibNumVa1.OutputPorts("Output"), andFlowCalibResetNumValue.InputPorts("Input2"))
             ' The network variable conditional needs the current KFactor as well as KFactorNum.
             ' The numeric conditionals need only KFactorNum, which selects the object they
             ' overwrite.
@@ -650,30 +650,30 @@ Namespace Shapes.Blocks.ShortStack
             Block.CreateLink(kFactorNumIncomingTagNameKFactorNumTag3.OutputPorts("Output"), simpleConditionalKFactorNumConstant.InputPorts("KFactorNum"))
             ' Because the reset enable is also an input of the K-factor gate, a K-factor is
             ' recomputed only when the flow calibration reset is enabled too.
-            Block.CreateLink(enFlowCalibResetIncomingTagNameEnFlowCalibRese3.OutputPorts("Output"), andXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXX.InputPorts("Input3"))
-            Block.CreateLink(betweenXXXXXXXXXXXXXXXXXXXLimitFlowCalib.OutputPorts("Output"), andXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXX4.InputPorts("Input1"))
-            Block.CreateLink(greaterThanXXXXXXXXXXXXXXXXXXXXFlowCalibNumCon.OutputPorts("Output"), andXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXX4.InputPorts("Input2"))
-            Block.CreateLink(flowCalibNumIncomingTagNameFlowCalibNumTagXXX3.OutputPorts("Output"), greaterThanXXXXXXXXXXXXXXXXXXXXFlowCalibNumCon.InputPorts("Input1"))
-            Block.CreateLink(constantXXXXXXXXXXXXXXXXXXXXNumericConstant.OutputPorts("Output"), greaterThanXXXXXXXXXXXXXXXXXXXXFlowCalibNumCon.InputPorts("Input2"))
-            Block.CreateLink(andXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXX4.OutputPorts("Output"), enFlowCalibResetOutgoingTagNameEnFlowCalib.InputPorts("Input"))
-            Block.CreateLink(betweenXXXXXXXXXXXXXXXXXXXLimitKFactor.OutputPorts("Output"), andXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXX.InputPorts("Input1"))
-            Block.CreateLink(enKFactorCalcIncomingTagNameEnKFactorCalcTag.OutputPorts("Output"), andXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXX5.InputPorts("Input1"))
+            Block.CreateLink(enFlowCalibResetIncomingTagNameEnFlowCalibRese3.OutputPorts("Output"), andEnKFactorCalc.InputPorts("Input3"))
+            Block.CreateLink(betweenLimitFlowCalib.OutputPorts("Output"), andEnFlowCalibReset.InputPorts("Input1"))
+            Block.CreateLink(greaterThanFlowCalibNum.OutputPorts("Output"), andEnFlowCalibReset.InputPorts("Input2"))
+            Block.CreateLink(flowCalibNumIncomingTagNameFlowCalibNumTag3.OutputPorts("Output"), greaterThanFlowCalibNum.InputPorts("Input1"))
+            Block.CreateLink(flowCalibNumLimitConstant.OutputPorts("Output"), greaterThanFlowCalibNum.InputPorts("Input2"))
+            Block.CreateLink(andEnFlowCalibReset.OutputPorts("Output"), enFlowCalibResetOutgoingTagNameEnFlowCalib.InputPorts("Input"))
+            Block.CreateLink(betweenLimitKFactor.OutputPorts("Output"), andEnKFactorCalc.InputPorts("Input1"))
+            Block.CreateLink(enKFactorCalcIncomingTagNameEnKFactorCalcTag.OutputPorts("Output"), andKFactorNvi.InputPorts("Input1"))
             ' Each K-factor conditional runs only when EnKFactor_Calc and its own KFactor type tag
             ' are both true.
-            Block.CreateLink(andXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXX5.OutputPorts("Output"), simpleConditionalKFactorNvi.InputPorts("Enabled"))
-            Block.CreateLink(andXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXX6.OutputPorts("Output"), simpleConditionalKFactorNumConstant.InputPorts("Enabled"))
-            Block.CreateLink(enKFactorCalcIncomingTagNameEnKFactorCalcTag1.OutputPorts("Output"), andXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXX6.InputPorts("Input1"))
-            Block.CreateLink(kFactorNumConstantIncomingTagNameKFactorNumCon1.OutputPorts("Output"), andXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXX6.InputPorts("Input2"))
-            Block.CreateLink(andXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXX7.OutputPorts("Output"), simpleConditionalKFactorNumValue.InputPorts("Enabled"))
-            Block.CreateLink(enKFactorCalcIncomingTagNameEnKFactorCalcTag2.OutputPorts("Output"), andXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXX7.InputPorts("Input1"))
-            Block.CreateLink(kFactorNumValueIncomingTagNameKFactorNumValue2.OutputPorts("Output"), andXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXX7.InputPorts("Input2"))
+            Block.CreateLink(andKFactorNvi.OutputPorts("Output"), simpleConditionalKFactorNvi.InputPorts("Enabled"))
+            Block.CreateLink(andKFactorNumConstant.OutputPorts("Output"), simpleConditionalKFactorNumConstant.InputPorts("Enabled"))
+            Block.CreateLink(enKFactorCalcIncomingTagNameEnKFactorCalcTag1.OutputPorts("Output"), andKFactorNumConstant.InputPorts("Input1"))
+            Block.CreateLink(kFactorNumConstantIncomingTagNameKFactorNumCon1.OutputPorts("Output"), andKFactorNumConstant.InputPorts("Input2"))
+            Block.CreateLink(andKFactorNumValue.OutputPorts("Output"), simpleConditionalKFactorNumValue.InputPorts("Enabled"))
+            Block.CreateLink(enKFactorCalcIncomingTagNameEnKFactorCalcTag2.OutputPorts("Output"), andKFactorNumValue.InputPorts("Input1"))
+            Block.CreateLink(kFactorNumValueIncomingTagNameKFactorNumValue2.OutputPorts("Output"), andKFactorNumValue.InputPorts("Input2"))
 
             ' exported links
             '////////////////////////////////////////////
-            Block.CreateLink(Me.InputPorts("DiffPressure"), maxXXXXXXXXXXXXXXXXXXXXFlowCalib.InputPorts("Input1"))
+            Block.CreateLink(Me.InputPorts("DiffPressure"), maxDiffPressure.InputPorts("Input1"))
             ' KFactor feeds the Multiply directly. It is also tagged for the network variable
             ' recalculation, which needs the current value.
-            Block.CreateLink(Me.InputPorts("KFactor"), multiplyXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXXFlow.InputPorts("Input2"))
+            Block.CreateLink(Me.InputPorts("KFactor"), multiplyFlow.InputPorts("Input2"))
             Block.CreateLink(Me.InputPorts("KFactor"), kFactorOutgoingTagNameKFactorTag.InputPorts("Input"))
             ' KFactorNum and FlowCalibNum travel only through tags, to the Number inputs that
             ' select which object the conditionals write.
@@ -684,100 +684,100 @@ Namespace Shapes.Blocks.ShortStack
             ' Conditional block for KFactorNumConstant
             '#####################################################
 
-            Dim divideXXXXXXXXXXXXXXXXXKFactorConstant As New Divide()
-            Dim kFactorConstantXXXXXXXXXXXXXXXXXXXXXXXXXKFactor As New GenericShortStackNumericConstant()
+            Dim divideKFactorAsNumericConstant As New Divide()
+            Dim kFactorGenericShortStackNumericConstant As New GenericShortStackNumericConstant()
 
-            divideXXXXXXXXXXXXXXXXXKFactorConstant.Bounds = New Rectangle(252, 60, 96, 60)
-            kFactorConstantXXXXXXXXXXXXXXXXXXXXXXXXXKFactor.Bounds = New Rectangle(564, 48, 132, 60)
-            kFactorConstantXXXXXXXXXXXXXXXXXXXXXXXXXKFactor.Name = "KFactor"
+            divideKFactorAsNumericConstant.Bounds = New Rectangle(252, 60, 96, 60)
+            kFactorGenericShortStackNumericConstant.Bounds = New Rectangle(564, 48, 132, 60)
+            kFactorGenericShortStackNumericConstant.Name = "KFactor"
 
-            simpleConditionalKFactorNumConstant.Shapes.Add(divideXXXXXXXXXXXXXXXXXKFactorConstant)
-            simpleConditionalKFactorNumConstant.Shapes.Add(kFactorConstantXXXXXXXXXXXXXXXXXXXXXXXXXKFactor)
+            simpleConditionalKFactorNumConstant.Shapes.Add(divideKFactorAsNumericConstant)
+            simpleConditionalKFactorNumConstant.Shapes.Add(kFactorGenericShortStackNumericConstant)
 
             ' New K = FlowCalib / SqrtDP, written into the numeric constant selected by
             ' KFactorNum. Since Flow = SqrtDP × K, this makes Flow equal FlowCalib at the same
             ' pressure. For example, FlowCalib 50 and SqrtDP 20 give K = 2.5, and 20 × 2.5 = 50.
-            Block.CreateLink(divideXXXXXXXXXXXXXXXXXKFactorConstant.OutputPorts("Output"), kFactorConstantXXXXXXXXXXXXXXXXXXXXXXXXXKFactor.InputPorts("Input"))
+            Block.CreateLink(divideKFactorAsNumericConstant.OutputPorts("Output"), kFactorGenericShortStackNumericConstant.InputPorts("Input"))
 
-            Block.CreateLink(simpleConditionalKFactorNumConstant.InputPorts("FlowCalib"), divideXXXXXXXXXXXXXXXXXKFactorConstant.InputPorts("Input1"))
-            Block.CreateLink(simpleConditionalKFactorNumConstant.InputPorts("SqrtDP"), divideXXXXXXXXXXXXXXXXXKFactorConstant.InputPorts("Input2"))
-            Block.CreateLink(simpleConditionalKFactorNumConstant.InputPorts("KFactorNum"), kFactorConstantXXXXXXXXXXXXXXXXXXXXXXXXXKFactor.InputPorts("Number"))
+            Block.CreateLink(simpleConditionalKFactorNumConstant.InputPorts("FlowCalib"), divideKFactorAsNumericConstant.InputPorts("Input1"))
+            Block.CreateLink(simpleConditionalKFactorNumConstant.InputPorts("SqrtDP"), divideKFactorAsNumericConstant.InputPorts("Input2"))
+            Block.CreateLink(simpleConditionalKFactorNumConstant.InputPorts("KFactorNum"), kFactorGenericShortStackNumericConstant.InputPorts("Number"))
 
             ' Conditional block for KFactor
             '#####################################################
 
-            Dim divideXXXXXXXXXXXXXXXXXXFlowCalibKFactorValue As New Divide()
-            Dim kFactorConstantXXXXXXXXXXXXXXXXXXXXXXXXXKFactor1 As New GenericShortStackNetworkVariableInput()
-            Dim kFactorConstantXXXXXXXXXXXXXXXXXXXXXXXXXjustVa As New GenericShortStackNetworkVariableInput()
-            Dim divideXXXXXXXXXXXXXXXXXXKFactorValueXXXXXXXXXXX As New Divide()
-            Dim divideXXXXXXXXXXXXXXXXXXKFactorValue As New Divide()
+            Dim divideFlowCalibBySqrtDP As New Divide()
+            Dim kFactorGenericShortStackNetworkVariableInput As New GenericShortStackNetworkVariableInput()
+            Dim kFactorValueGenericShortStackNetworkVariableInput As New GenericShortStackNetworkVariableInput()
+            Dim divideKFactorByVariableValue As New Divide()
+            Dim divideKFactorAsNetworkVariable As New Divide()
 
-            divideXXXXXXXXXXXXXXXXXXFlowCalibKFactorValue.Bounds = New Rectangle(204, 132, 96, 60)
-            kFactorConstantXXXXXXXXXXXXXXXXXXXXXXXXXKFactor1.Bounds = New Rectangle(708, 120, 132, 60)
-            kFactorConstantXXXXXXXXXXXXXXXXXXXXXXXXXKFactor1.Name = "KFactor"
-            kFactorConstantXXXXXXXXXXXXXXXXXXXXXXXXXjustVa.Bounds = New Rectangle(168, 240, 132, 48)
-            kFactorConstantXXXXXXXXXXXXXXXXXXXXXXXXXjustVa.Name = "KFactor"
-            divideXXXXXXXXXXXXXXXXXXKFactorValueXXXXXXXXXXX.Bounds = New Rectangle(372, 228, 96, 60)
-            divideXXXXXXXXXXXXXXXXXXKFactorValue.Bounds = New Rectangle(540, 132, 96, 60)
+            divideFlowCalibBySqrtDP.Bounds = New Rectangle(204, 132, 96, 60)
+            kFactorGenericShortStackNetworkVariableInput.Bounds = New Rectangle(708, 120, 132, 60)
+            kFactorGenericShortStackNetworkVariableInput.Name = "KFactor"
+            kFactorValueGenericShortStackNetworkVariableInput.Bounds = New Rectangle(168, 240, 132, 48)
+            kFactorValueGenericShortStackNetworkVariableInput.Name = "KFactor"
+            divideKFactorByVariableValue.Bounds = New Rectangle(372, 228, 96, 60)
+            divideKFactorAsNetworkVariable.Bounds = New Rectangle(540, 132, 96, 60)
 
-            simpleConditionalKFactorNvi.Shapes.Add(divideXXXXXXXXXXXXXXXXXXFlowCalibKFactorValue)
-            simpleConditionalKFactorNvi.Shapes.Add(kFactorConstantXXXXXXXXXXXXXXXXXXXXXXXXXKFactor1)
-            simpleConditionalKFactorNvi.Shapes.Add(kFactorConstantXXXXXXXXXXXXXXXXXXXXXXXXXjustVa)
-            simpleConditionalKFactorNvi.Shapes.Add(divideXXXXXXXXXXXXXXXXXXKFactorValueXXXXXXXXXXX)
-            simpleConditionalKFactorNvi.Shapes.Add(divideXXXXXXXXXXXXXXXXXXKFactorValue)
+            simpleConditionalKFactorNvi.Shapes.Add(divideFlowCalibBySqrtDP)
+            simpleConditionalKFactorNvi.Shapes.Add(kFactorGenericShortStackNetworkVariableInput)
+            simpleConditionalKFactorNvi.Shapes.Add(kFactorValueGenericShortStackNetworkVariableInput)
+            simpleConditionalKFactorNvi.Shapes.Add(divideKFactorByVariableValue)
+            simpleConditionalKFactorNvi.Shapes.Add(divideKFactorAsNetworkVariable)
 
             ' New K = (FlowCalib / SqrtDP) / (KFactor / variable value). The KFactor input divided
             ' by the network variable's own value gives the scale between the two, so dividing by
             ' it puts the result back in the variable's own units before it is written. For
             ' example, FlowCalib 50, SqrtDP 20, KFactor 5 and variable value 2 give 2.5 / 2.5 = 1.
-            Block.CreateLink(divideXXXXXXXXXXXXXXXXXXFlowCalibKFactorValue.OutputPorts("Output"), divideXXXXXXXXXXXXXXXXXXKFactorValue.InputPorts("Input1"))
-            Block.CreateLink(kFactorConstantXXXXXXXXXXXXXXXXXXXXXXXXXjustVa.OutputPorts("Output"), divideXXXXXXXXXXXXXXXXXXKFactorValueXXXXXXXXXXX.InputPorts("Input2"))
-            Block.CreateLink(divideXXXXXXXXXXXXXXXXXXKFactorValueXXXXXXXXXXX.OutputPorts("Output"), divideXXXXXXXXXXXXXXXXXXKFactorValue.InputPorts("Input2"))
-            Block.CreateLink(divideXXXXXXXXXXXXXXXXXXKFactorValue.OutputPorts("Output"), kFactorConstantXXXXXXXXXXXXXXXXXXXXXXXXXKFactor1.InputPorts("Input"))
+            Block.CreateLink(divideFlowCalibBySqrtDP.OutputPorts("Output"), divideKFactorAsNetworkVariable.InputPorts("Input1"))
+            Block.CreateLink(kFactorValueGenericShortStackNetworkVariableInput.OutputPorts("Output"), divideKFactorByVariableValue.InputPorts("Input2"))
+            Block.CreateLink(divideKFactorByVariableValue.OutputPorts("Output"), divideKFactorAsNetworkVariable.InputPorts("Input2"))
+            Block.CreateLink(divideKFactorAsNetworkVariable.OutputPorts("Output"), kFactorGenericShortStackNetworkVariableInput.InputPorts("Input"))
 
-            Block.CreateLink(simpleConditionalKFactorNvi.InputPorts("FlowCalib"), divideXXXXXXXXXXXXXXXXXXFlowCalibKFactorValue.InputPorts("Input1"))
-            Block.CreateLink(simpleConditionalKFactorNvi.InputPorts("SqrtDP"), divideXXXXXXXXXXXXXXXXXXFlowCalibKFactorValue.InputPorts("Input2"))
-            Block.CreateLink(simpleConditionalKFactorNvi.InputPorts("KFactor"), divideXXXXXXXXXXXXXXXXXXKFactorValueXXXXXXXXXXX.InputPorts("Input1"))
-            Block.CreateLink(simpleConditionalKFactorNvi.InputPorts("KFactorNum"), kFactorConstantXXXXXXXXXXXXXXXXXXXXXXXXXKFactor1.InputPorts("Number"))
+            Block.CreateLink(simpleConditionalKFactorNvi.InputPorts("FlowCalib"), divideFlowCalibBySqrtDP.InputPorts("Input1"))
+            Block.CreateLink(simpleConditionalKFactorNvi.InputPorts("SqrtDP"), divideFlowCalibBySqrtDP.InputPorts("Input2"))
+            Block.CreateLink(simpleConditionalKFactorNvi.InputPorts("KFactor"), divideKFactorByVariableValue.InputPorts("Input1"))
+            Block.CreateLink(simpleConditionalKFactorNvi.InputPorts("KFactorNum"), kFactorGenericShortStackNetworkVariableInput.InputPorts("Number"))
             ' Both network variable shapes take the same KFactorNum, so the value read and the
             ' value written are the same variable.
-            Block.CreateLink(simpleConditionalKFactorNvi.InputPorts("KFactorNum"), kFactorConstantXXXXXXXXXXXXXXXXXXXXXXXXXjustVa.InputPorts("Number"))
+            Block.CreateLink(simpleConditionalKFactorNvi.InputPorts("KFactorNum"), kFactorValueGenericShortStackNetworkVariableInput.InputPorts("Number"))
 
 
             ' Conditional block for flow calib reset numeric constant
             '#####################################################
 
-            Dim constantXXXXXXXXXXXXXXXXXXXXXNumericValue As New InternalConstantNumeric()
+            Dim resetValueForNumConstant As New InternalConstantNumeric()
             Dim flowCalibGenericShortStackNumericConstant As New GenericShortStackNumericConstant()
 
-            constantXXXXXXXXXXXXXXXXXXXXXNumericValue.Bounds = New Rectangle(24, 48, 96, 12)
+            resetValueForNumConstant.Bounds = New Rectangle(24, 48, 96, 12)
             flowCalibGenericShortStackNumericConstant.Bounds = New Rectangle(192, 12, 132, 60)
             flowCalibGenericShortStackNumericConstant.Name = "FlowCalib"
 
-            simpleConditionalFlowCalibResetNumConstant.Shapes.Add(constantXXXXXXXXXXXXXXXXXXXXXNumericValue)
+            simpleConditionalFlowCalibResetNumConstant.Shapes.Add(resetValueForNumConstant)
             simpleConditionalFlowCalibResetNumConstant.Shapes.Add(flowCalibGenericShortStackNumericConstant)
 
             ' The reset writes the internal constant's output into the numeric constant selected
             ' by FlowCalibNum.
-            Block.CreateLink(constantXXXXXXXXXXXXXXXXXXXXXNumericValue.OutputPorts("Output"), flowCalibGenericShortStackNumericConstant.InputPorts("Input"))
+            Block.CreateLink(resetValueForNumConstant.OutputPorts("Output"), flowCalibGenericShortStackNumericConstant.InputPorts("Input"))
             Block.CreateLink(simpleConditionalFlowCalibResetNumConstant.InputPorts("FlowCalibNum"), flowCalibGenericShortStackNumericConstant.InputPorts("Number"))
 
             ' Conditional block for flow calib reset nvi
             '#####################################################
 
-            Dim constantXXXXXXXXXXXXXXXXXXXXXNviValue As New InternalConstantNumeric()
-            Dim constantXXXXXXXXXXXXXXXXXXXXXValueGenericShortStackNetworkVariableInput As New GenericShortStackNetworkVariableInput()
+            Dim resetValueForNvi As New InternalConstantNumeric()
+            Dim flowCalibGenericShortStackNetworkVariableInput As New GenericShortStackNetworkVariableInput()
 
-            constantXXXXXXXXXXXXXXXXXXXXXNviValue.Bounds = New Rectangle(24, 48, 96, 12)
-            constantXXXXXXXXXXXXXXXXXXXXXValueGenericShortStackNetworkVariableInput.Bounds = New Rectangle(192, 12, 132, 84)
-            constantXXXXXXXXXXXXXXXXXXXXXValueGenericShortStackNetworkVariableInput.Name = "FlowCalib"
+            resetValueForNvi.Bounds = New Rectangle(24, 48, 96, 12)
+            flowCalibGenericShortStackNetworkVariableInput.Bounds = New Rectangle(192, 12, 132, 84)
+            flowCalibGenericShortStackNetworkVariableInput.Name = "FlowCalib"
 
-            simpleConditionalFlowCalibResetNvi.Shapes.Add(constantXXXXXXXXXXXXXXXXXXXXXNviValue)
-            simpleConditionalFlowCalibResetNvi.Shapes.Add(constantXXXXXXXXXXXXXXXXXXXXXValueGenericShortStackNetworkVariableInput)
+            simpleConditionalFlowCalibResetNvi.Shapes.Add(resetValueForNvi)
+            simpleConditionalFlowCalibResetNvi.Shapes.Add(flowCalibGenericShortStackNetworkVariableInput)
 
             ' Same reset for a network variable target, selected by FlowCalibNum.
-            Block.CreateLink(constantXXXXXXXXXXXXXXXXXXXXXNviValue.OutputPorts("Output"), constantXXXXXXXXXXXXXXXXXXXXXValueGenericShortStackNetworkVariableInput.InputPorts("Input"))
-            Block.CreateLink(simpleConditionalFlowCalibResetNvi.InputPorts("FlowCalibNum"), constantXXXXXXXXXXXXXXXXXXXXXValueGenericShortStackNetworkVariableInput.InputPorts("Number"))
+            Block.CreateLink(resetValueForNvi.OutputPorts("Output"), flowCalibGenericShortStackNetworkVariableInput.InputPorts("Input"))
+            Block.CreateLink(simpleConditionalFlowCalibResetNvi.InputPorts("FlowCalibNum"), flowCalibGenericShortStackNetworkVariableInput.InputPorts("Number"))
 
             ' Conditional block for KFactor numerical value
             '#####################################################
@@ -803,18 +803,18 @@ Namespace Shapes.Blocks.ShortStack
             ' Conditional block for flow calib reset numeric value
             '#####################################################
 
-            Dim constantXXXXXXXXXXXXXXXXXXXXXNumericValue1 As New InternalConstantNumeric()
+            Dim resetValueForNumValue As New InternalConstantNumeric()
             Dim flowCalibGenericShortStackNumericValue As New GenericShortStackNumericValue()
 
-            constantXXXXXXXXXXXXXXXXXXXXXNumericValue1.Bounds = New Rectangle(24, 48, 96, 12)
+            resetValueForNumValue.Bounds = New Rectangle(24, 48, 96, 12)
             flowCalibGenericShortStackNumericValue.Bounds = New Rectangle(192, 12, 144, 60)
             flowCalibGenericShortStackNumericValue.Name = "FlowCalib"
 
-            simpleConditionalFlowCalibResetNumValue.Shapes.Add(constantXXXXXXXXXXXXXXXXXXXXXNumericValue1)
+            simpleConditionalFlowCalibResetNumValue.Shapes.Add(resetValueForNumValue)
             simpleConditionalFlowCalibResetNumValue.Shapes.Add(flowCalibGenericShortStackNumericValue)
 
             ' Same reset for a numeric value target, selected by FlowCalibNum.
-            Block.CreateLink(constantXXXXXXXXXXXXXXXXXXXXXNumericValue1.OutputPorts("Output"), flowCalibGenericShortStackNumericValue.InputPorts("Input"))
+            Block.CreateLink(resetValueForNumValue.OutputPorts("Output"), flowCalibGenericShortStackNumericValue.InputPorts("Input"))
             Block.CreateLink(simpleConditionalFlowCalibResetNumValue.InputPorts("FlowCalibNum"), flowCalibGenericShortStackNumericValue.InputPorts("Number"))
         End Sub
 
