@@ -41,7 +41,7 @@ Public Class DeviceFile
         m_ModificationDate = New GenericBacnetProperty(Of Date)(Me, "m_ModificationDate")
 
         ' Archive can change - the value is refreshed when the property is read
-        ' GXT-312 : the value of Archive is considered to change over time, whereas the standard says 
+        ' The value of Archive is considered to change over time, whereas the standard says 
         ' it is unknown if it can change.
         m_Archive = New GenericBacnetProperty(Of Boolean)(Me, "m_Archive")
 

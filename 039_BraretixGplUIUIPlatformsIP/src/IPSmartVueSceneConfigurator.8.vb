@@ -304,7 +304,7 @@ Partial Public Class IPSmartVueSceneConfigurator
             End If
         Next
 
-        'UC-2615: Special case for DelayRegisters
+        'Special case for DelayRegisters
         If registerType Is GetType(Model.Configuration.Common.SmartVueDelayRegister) Then
             'Add separator
             If editor.CustomEnumItems.Count > 0 Then

@@ -2,7 +2,7 @@ Imports Braretix.Gpl.Model.Compilation.ShortStack
 Imports Braretix.Gpl.Model.Compilation.StackBased
 
 ''' <summary>
-''' The compiler (job 5) sizes and encodes each instruction as the device reads it: a stack operand
+''' The compiler sizes and encodes each instruction as the device reads it: a stack operand
 ''' above 254 takes the 0xFF escape form, data values are little-endian Singles, and DROPX
 ''' removes as many stack entries as its operand says.
 ''' </summary>

@@ -314,7 +314,6 @@ Namespace UI.Managers
 
         Public Property TextBox() As TextBox
             Get
-                ' TFS 26804
                 ' Store the return value of the change
                 ' ensures that the correct control is 
                 ' used to resonate with the day view
@@ -589,13 +588,11 @@ Namespace UI.Managers
 
         Private m_Key As String
 
-        ' TFS 26776
         ' Used to manage the process of validating the selected 
         ' timeframe before deleting an existing appointment or
         ' creating a new one...
         Private m_TimerAllowEditCount As Int32
 
-        ' TFS 26776
         ' Used to identify whether or not the handlers have already 
         ' been addressed...
         Protected m_HandlerConut As Int32 = 0
@@ -678,7 +675,6 @@ Namespace UI.Managers
         End Sub
 
         Private Sub DayViewMouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
-            ' TFS 26804
             ' The following code needs to be addressed to ensure that the 
             ' Editor is options are created on single clicks as well as double clicks
             ' However when the editor is active and the appointment dialog is activated
@@ -686,7 +682,6 @@ Namespace UI.Managers
             ' and validation needs to be established...
 
             If CalendarInfo.SelectedAppointments.Count = 1 AndAlso Not Editor.IsInEditMode Then
-                ' TFS 26776
                 ' The edit control is now subject to a delay
                 ' before the edit mode is activated.
                 TimerAllowEditOn()
@@ -721,7 +716,6 @@ Namespace UI.Managers
                 End If
 
 
-                ' TFS 26776
                 ' Create handler...
                 If (Not (m_DayView) Is Nothing) Then
 
@@ -762,7 +756,6 @@ Namespace UI.Managers
                     RemoveHandler m_Application.EditingRequest, AddressOf ApplicationEditingRequest
                 End If
 
-                ' TFS 26776
                 ' Remove handler...
                 If (Not (m_DayView) Is Nothing) Then
 
@@ -811,7 +804,6 @@ Namespace UI.Managers
         End Sub
 
         Public Sub EditorEnterEditModeOn(item As DCAppointment)
-            ' TFS 26804
             ' Not ideal, but allowing the edit mode to activate immediately
             ' will trigger a timing issue if the appointment is selected and 
             ' removed...  However the delay in the click event may cause issues
@@ -1183,7 +1175,6 @@ Namespace UI.Managers
             ' transaction process is allowed to work.
 
             If e.Owner Is TextBox AndAlso Editor.IsInEditMode Then
-                ' TFS 26804
                 ' Address the deletion of items from the navigation treeview 
                 ' while in edit mode...
 
@@ -1236,7 +1227,6 @@ Namespace UI.Managers
 #Region " Time Allow Edit "
 
         Private Sub TimerAllowEditOn()
-            ' TFS 26776
             ' Reset the counter count...
             m_TimerAllowEditCount = 0
 

@@ -88,7 +88,7 @@ Public MustInherit Class EventAgentBase
 
     Protected Overrides Sub CreateAppointmentAndEnterEditMode()
         ' n'utiliser pas l'activation d'entree en mode d'edition de la methode de baseclass de l'application
-        ' car <see cref="Editor.Edit"/> ne marche pas avec la correction des problemes de PRO-149
+        ' car <see cref="Editor.Edit"/> ne marche pas avec la correction des problemes
 
         ' verify what verify that is selected range is valide and not error
         ' verify what verify that selectd time range haven't a full day in ranges

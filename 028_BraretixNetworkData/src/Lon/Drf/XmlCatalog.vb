@@ -66,7 +66,6 @@ Friend Class XmlCatalog
     Friend Overrides Sub Initialize()
         ' Sanity check
         If DrfManager.CatalogSanityCheckEnabled AndAlso Not Directory.Exists(DrfManager.XmlDrfDirectory) Then
-            ' (Case 14163)
             Throw New DrfException($"The DRFs catalog path {DrfManager.XmlDrfDirectory} does not exist.")
         End If
         ' On Windows a three-letter pattern like "*.xml" also matches longer extensions such as
@@ -80,7 +79,6 @@ Friend Class XmlCatalog
         ' The standard set is looked up with the empty program id and without throwing, so a
         ' missing set shows up as Nothing here.
         If DrfManager.CatalogSanityCheckEnabled AndAlso GetFileFromProgramId(Of TypeFile)(FileScope.Standard, ProgramIdInfo.Empty, False) Is Nothing Then
-            ' (Case 13847)
             Throw New DrfException($"The standard DRF set cannot be found for catalog {DrfManager.XmlDrfDirectory}.")
         End If
 
@@ -276,7 +274,6 @@ Friend Class XmlCatalog
                     Next
 
                     If String.IsNullOrEmpty(fileName) AndAlso throwError Then
-                        ' (Case 14163)
                         Throw New DrfException($"Failed to identify files having the scope '{fileScope.ToString}' and the program id '{programID.ToString(fileScope)}'.")
                     End If
 

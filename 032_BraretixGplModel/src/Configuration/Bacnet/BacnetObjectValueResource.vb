@@ -256,7 +256,7 @@ Namespace Configuration.Bacnet
         ''' value at the lower index has its alarm enabled.
         ''' </summary>
         Private Function IsCompatibleConfigurations(ByVal index1 As Integer, ByVal index2 As Integer) As Boolean
-            ' BSW-4862: All alarms need to be either commandable or not (when there are any active alarms)
+            ' All alarms need to be either commandable or not (when there are any active alarms)
             If Me.IsCommandableResourceIndex(index2) <> Me.IsCommandableResourceIndex(index1) Then
                 Dim index As Integer = Math.Min(index1, index2)
                 Dim value = TryCast(Me.ResourceManager.GetResourceInfo(Me.GetType(), index, True), IBacnetAlarmParametersProvider)

@@ -601,7 +601,6 @@ Namespace Configuration.ShortStack
         CType(nv, ILonDataObject).ChangeFormat(Format.Clone(), True)
         WriteConfigurationProperties(DevicePlatform)
 
-        'REQ-2743
         'CreateInactiveResource(resource type, index). Then, use this NV definition resource to push configuration properties to the device.
         'This NV Definition resource hold all binding information.
         Dim nvDefinitionResource As ShortStackNvDefinitionResource = CType(Me.ResourceManager.CreateInactiveResource(GetType(ShortStackNvDefinitionResource), 0), ShortStackNvDefinitionResource)
@@ -655,7 +654,7 @@ Namespace Configuration.ShortStack
         If unit IsNot Nothing Then
           Me.ResourceFormat = New EngineeringUnitsFormat(unit)
         ElseIf Not String.IsNullOrEmpty(unitName) Then
-          'REQ-2560 avoid autoselection
+          'Avoid autoselection
           Me.ResourceFormat = New DrfFormat([Format].Clone())
           CType(Me.ResourceFormat, DrfFormat).AutoSelect = False
         End If

@@ -600,7 +600,7 @@ Namespace Configuration.ShortStack
             ElseIf e.PropertyName.Equals("Index") Then
                 ' Indexes at or beyond the platform maximum are not sent to the device.
                 If Index < Project.DevicePlatform.GetMaximumNumberOfResource(Me.GetType) Then
-                    'Update the device object when the index of the resource changes (DEV-3116)
+                    'Update the device object when the index of the resource changes
                     ConfigureDeviceAsync(DevicePlatform)
                 End If
             End If

@@ -792,7 +792,7 @@ Namespace Configuration.ShortStack
 
 		Private Function FindSunblindOutputFromModule(lightSunblindModule As ShortStackLightAndSunblindModuleResource) As ShortStackSunblindOutputResource
 			For Each relation As ResourceRelationship In lightSunblindModule.GetRelationsAsSource(GetType(ShortStackSunblindOutputResource))
-				' NPT-4985 Compare the programmer name in a case-insensitive fashion
+				' Compare the programmer name in a case-insensitive fashion
 				If String.Equals(CType(relation.ToResource, ShortStackSunblindOutputResource).ProgrammerName.Value, ProgrammerName.Value, StringComparison.InvariantCultureIgnoreCase) Then
 					Return CType(relation.ToResource, ShortStackSunblindOutputResource)
 				End If
@@ -806,7 +806,7 @@ Namespace Configuration.ShortStack
 
 		Protected Overrides Sub DeserializeProperty(prop As Braretix.Shared.Properties.ObjectProperty, info As System.Runtime.Serialization.SerializationInfo)
 			MyBase.DeserializeProperty(prop, info)
-			' NPT-497 : Deserialize the composed-properties
+			' Deserialize the composed-properties
 			If prop Is TranslationOptions Then
 				' The Boolean is restored from bit 0 of the options, since the Boolean itself is
 				' not serialized.

@@ -70,7 +70,6 @@ Namespace Debug.ShortStack
         Private m_StartDebugFailCount As Integer
         Private m_ReadFileThread As Threading.Thread
 
-        ' Jira SUP-9882
         Private m_LastDebugPointReceivedDate As Date
         Private m_CurrentNumberOfLoopsWithoutDebug As Integer
         Private m_DebugRefreshTime As Double = 1
@@ -92,9 +91,6 @@ Namespace Debug.ShortStack
             End Get
         End Property
 
-        ''' <summary>
-        ''' Jira 9882
-        ''' </summary>
         Public Property DebugRefreshTime As Double
             Get
                 Return m_DebugRefreshTime
@@ -182,7 +178,6 @@ Namespace Debug.ShortStack
                     m_Monitor.StartMonitoring()
                 End Try
 
-                ' Jira SUP-9882
                 m_LastDebugPointReceivedDate = DateTime.Now
                 ' Starting estimate is 368640 divided by the code size, never below 1. A code size
                 ' of 4096 gives 90; any size above 368640 gives 1; a code size of zero throws

@@ -150,7 +150,7 @@ Public Class BlockState
             m_ResourceIndex = DirectCast(block, ILimitedResource).Index
         End If
 
-        'Jira 3077 - If the block is a compositeblock, has UserCustomizable set to True, then get the PageSetup property
+        'If the block is a compositeblock, has UserCustomizable set to True, then get the PageSetup property
         If (options And BlockStateOptions.PageSetup) = BlockStateOptions.PageSetup Then
             ' Page setup is captured only for user-customizable composite blocks. Otherwise
             ' m_PageSetup stays Nothing and Restore leaves the page setup alone.
@@ -178,7 +178,6 @@ Public Class BlockState
 
     End Sub
     Public Sub Restore(ByVal block As Block, ByVal mappingsFromSourceToTargetBlocks As Dictionary(Of Block, Block))
-        'Code Added for bug 3375
         Me.Restore(block, mappingsFromSourceToTargetBlocks, BlockStateOptions.All)
     End Sub
 
@@ -206,7 +205,7 @@ Public Class BlockState
                 ' Second, get the block references from the link, but take the blocks from the newly created block
                 Dim fromBlock As Block = link.FromPort.Block
                 Dim toBlock As Block = link.ToPort.Block
-                'Jira 3375 - If dictionary is asked for, set the from and to blocks properly
+                'If dictionary is asked for, set the from and to blocks properly
                 If (mappingsFromSourceToTargetBlocks IsNot Nothing) Then
                     ' Blocks missing from the mapping are used as they are.
                     fromBlock = If(mappingsFromSourceToTargetBlocks.ContainsKey(fromBlock), mappingsFromSourceToTargetBlocks(fromBlock), fromBlock)
@@ -267,7 +266,7 @@ Public Class BlockState
             End If
         End If
 
-        'Jira 3077 - If the restore option is page setup and block state is composite block or block has UserCustomizable set to True, then Page setup property will be restored
+        'If the restore option is page setup and block state is composite block or block has UserCustomizable set to True, then Page setup property will be restored
         If (options And BlockStateOptions.PageSetup) = BlockStateOptions.PageSetup AndAlso Not m_PageSetup Is Nothing Then
 
             Dim composite As CompositeBlock = TryCast(block, CompositeBlock)
@@ -291,7 +290,7 @@ Public Class BlockState
 #End Region
 
 #Region "Methods (Private)"
-    'Bug 3287: Verify if we can link the IInputPort and an IOutputPort on a block
+    'Verify if we can link the IInputPort and an IOutputPort on a block
     Private Function CanLinkPortsTogether(ByVal fromPort As IOutputPort, ByVal toPort As IInputPort) As Boolean
 
         'We'll get the documents of the blocks for which we need to create a link.

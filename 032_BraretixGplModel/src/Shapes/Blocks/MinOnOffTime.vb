@@ -60,7 +60,6 @@ Public Class MinOnOffTime
 
 #End Region
 
-    ' TFS #2797
     ' Enabled by default
     <NonSerialized> _
     Private m_ResourceManagementEnabled As Boolean = True

@@ -131,7 +131,6 @@ Namespace Shapes.Blocks
             'Set AllowCustomBlockCopy true so we get free copy of one literal 
             ' linked to the index property. V9 Block Migration 110 Network Input Variable
             Me.IndexProperty.AllowCustomBlockCopy = True
-            '2014-10-27 CR#37659
             Me.Properties.Add(New IntegerProperty("MeasurementSystem",
                               MeasurementSystem.Metric, MeasurementSystem.Metric))
         End Sub
@@ -140,7 +139,7 @@ Namespace Shapes.Blocks
         Public Sub CreateBlocks()
 
             'Create the blocks
-            '2017-08-23  CR#1235779 Fix wrongly display of the NVI and NVO shape
+            'Fix wrongly display of the NVI and NVO shape
             Dim nvi As New NetworkVariableOutputInternal()
             ' Both internal blocks are NetworkVariableOutputInternal. This block's Index property
             ' is linked to the Index property of each, so one index serves both.
@@ -244,7 +243,6 @@ Namespace Shapes.Blocks
             End Set
         End Property
 
-        'CR#37659
         'This method assign the divider, multiplier & Offset value of the Network Variable Input to the Conversion (input) 
         'Sub-Block depending on a particular measurement system
         Private Sub AssignMeasurementUnitParameter()

@@ -366,7 +366,7 @@ Namespace Shapes.Blocks
             ' When loaded from the clipboard, the measurement setting
             '   must be manually assigned, otherwise we break the system
             '   of measurement update that relies on the measurement setting property changed event
-            ' The MeasurementSystem property setter will not cause the block to be marked as modified (bug fix of GDC-4652)
+            ' The MeasurementSystem property setter will not cause the block to be marked as modified
             If Project IsNot Nothing Then
                 ' Only direct children are updated. Shapes nested inside a child composite are not
                 ' visited here, and nothing is assigned while Project is Nothing.

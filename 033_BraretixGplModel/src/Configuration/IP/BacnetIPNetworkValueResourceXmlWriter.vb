@@ -65,7 +65,7 @@ Public Class BacnetIPNetworkValueResourceXmlWriter
     Protected Overrides Sub WriteVirtualPropertiesToXmlNode(node As XmlNode)
         MyBase.WriteVirtualPropertiesToXmlNode(node)
 
-        ' DE-4617- Write sub tag that refers to the broadcast of BOs with PV for object identifier for BACnet broadcast management.
+        ' Write sub tag that refers to the broadcast of BOs with PV for object identifier for BACnet broadcast management.
         ' -> Only for Targets => Any Devices => "Receive Broadcast" Input Values
         If ObjectToWrite.UseAnyDevices.Value AndAlso ObjectToWrite.Operation.Value = BacnetIPNetworkValueOperation.ReadRemoteProperty AndAlso
            ObjectToWrite.ReadMethod.Value = BacnetIPNetworkValueReadMethod.ReceiveBroadcast Then

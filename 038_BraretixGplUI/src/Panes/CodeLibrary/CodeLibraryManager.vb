@@ -22,7 +22,6 @@ Public Class CodeLibraryManager
 #Region " Private Classes "
 
    ''' <summary>
-   ''' SPT-871.
    ''' <para>Code libraries treeView comparer.</para>
    ''' </summary>
    ''' <remarks></remarks>
@@ -87,7 +86,6 @@ Public Class CodeLibraryManager
    Private WithEvents m_SearchTextBox As UltraWinEditors.UltraTextEditor
 
    ''' <summary>
-   ''' SDP-855.
    ''' <para>Gets the value of treeView's 'Extended' property.</para>
    ''' </summary>
    ''' <value></value>
@@ -116,7 +114,6 @@ Public Class CodeLibraryManager
    End Property
 
    ''' <summary>
-   ''' SPE-136:
    ''' <para>Gets the code library node selected in the treeView.</para>
    ''' </summary>
    ''' <value> The code library node. </value>
@@ -156,11 +153,10 @@ Public Class CodeLibraryManager
          treeView.DrawFilter = Me.m_DrawFilter
          treeView.DisplayStyle = UltraTreeDisplayStyle.WindowsAtLeastXP
 
-         ' SDP-831: Sorting changed to sort alphabetically and brings folder to the top.
+         ' Sorting changed to sort alphabetically and brings folder to the top.
          treeView.Override.SortComparer = New TreeViewSortComparer
 
 
-         ' SPT-918
          treeView.BringToFront()
 
          'Add handling of search text box
@@ -169,7 +165,6 @@ Public Class CodeLibraryManager
    End Sub
 
    ''' <summary>
-   ''' SPT-871.
    ''' <para>Enables the treeView toolbar when it gains focus from the app.</para>
    ''' </summary>
    ''' <param name="sender"></param>
@@ -180,7 +175,6 @@ Public Class CodeLibraryManager
    End Sub
 
    ''' <summary>
-   ''' SPT-871.
    ''' <para>Disables the treeView toolbar when it loses focus from the app.</para>
    ''' </summary>
    ''' <param name="sender"></param>
@@ -372,7 +366,7 @@ Public Class CodeLibraryManager
          Dim newTreeNode As UltraWinTree.UltraTreeNode = Me.m_LatestNodeAdded
          Me.treeView.SelectedNodes.Clear()
          If Not newTreeNode Is Nothing Then
-            'SPT-871: Making the label editable right away is using BeginEdittext.
+            'Making the label editable right away is using BeginEdittext.
             ' But because of the first character that was being inserted from the keyboard and the new char,
             ' we need to force the treeview to not consider the BeginEdit as an edit, so we force an endEdit()
             ' before calling BeginEdit.
@@ -762,7 +756,7 @@ Public Class CodeLibraryManager
       Me.m_LatestNodeAdded = treeNode
       ' add node to the treeview
       intoTreeNodes.Add(treeNode)
-      ' SDP-831: Sorting changed to sort alphabetically and brings folder to the top.
+      ' Sorting changed to sort alphabetically and brings folder to the top.
       intoTreeNodes.Override.Sort = SortType.None
       intoTreeNodes.Override.Sort = SortType.Ascending
 
@@ -792,7 +786,7 @@ Public Class CodeLibraryManager
       ' Reenable tool
       EnableOrDisableTools(True)
       If Not e.TreeNode Is Nothing Then
-         ' SDP-831: Disallow illegal characters
+         ' Disallow illegal characters
          Dim hasInvalidCharacters As Boolean = False
          ' Node names are checked against file-name rules, and a rejected name is replaced by the
          ' stored name. Example: typing "a/b" restores the previous name.
@@ -1512,7 +1506,6 @@ Public Class CodeLibraryManager
    End Property
 
    ''' <summary>
-   ''' SDP-948.
    ''' <para>Gets or sets if names should be editable.</para>
    ''' </summary>
    <Utils.DCDescription("CodeLibraryManager_LabelEdit_DescriptionAttribute"),
@@ -1532,7 +1525,6 @@ Public Class CodeLibraryManager
    End Property
 
    ''' <summary>
-   ''' SPT-2265.
    ''' <para>Gets or sets whether the treeview can drag nodes.</para>
    ''' </summary>
    ''' <value></value>

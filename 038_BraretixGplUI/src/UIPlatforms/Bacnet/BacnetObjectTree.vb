@@ -15,7 +15,6 @@ Namespace UIPlatforms.Bacnet
 
     Public Class BacnetDisplayableResource
         Inherits DisplayableResource
-        'MMI-852
         Private m_Resource As AdvancedConfigurableResource
         Private Shared _AlarmImage As Image = BacnetUIPlatform.GetResourcesImage("Alarm")
 
@@ -52,14 +51,12 @@ Namespace UIPlatforms.Bacnet
                 AddHandler CType(Resource, ResourceUsageInfo).PropertyChanged, AddressOf OnResourceMemberPropertyChanged
             End If
 
-            'MMI-3373
             If TypeOf Container Is IBacnetAlarmProvider Then
                 ' Refreshing on the alarm property keeps the alarm mark from
                 ' ShouldDisplayImageAttribute up to date.
                 RefreshTriggerProperties.Add(CType(Container, IBacnetAlarmProvider).AlarmProperty)
             End If
 
-            ' DES-5518
             If TypeOf Resource Is BacnetObjectValueResource Then
                 RefreshTriggerProperties.Add(CType(Resource, BacnetObjectValueResource).ControllerSpecific)
             End If
@@ -77,7 +74,6 @@ Namespace UIPlatforms.Bacnet
         End Function
 
         Private Sub RegisterImageAttributes()
-            ' MMI-3373
             ImageAttributes.Add(New DisplayableObjectImageAttribute("Alarm", _AlarmImage, AddressOf ShouldDisplayImageAttribute))
         End Sub
 
@@ -215,7 +211,7 @@ Namespace UIPlatforms.Bacnet
             ' the generic node.
             If TypeOf resource Is BacnetSmartVueModuleResource Then
                 Return New BacnetSmartVueModelDisplayableResource(Me, resource)
-                'PSC-3045 : add UI element for every specific object type 
+                'Add UI element for every specific object type 
             ElseIf TypeOf resource Is BacnetLcdScreenResource Then
                 Return New BacnetLcdDisplayableResource(Me, CType(resource, BacnetLcdScreenResource))
             Else

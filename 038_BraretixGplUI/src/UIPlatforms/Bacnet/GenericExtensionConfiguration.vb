@@ -9,7 +9,7 @@ Public Class GenericExtensionConfiguration
         If DesignMode = False Then
             HelpProvider1.HelpNamespace = GplApplication.GetHelpFileNamePath()
             ' The extension type cannot be changed while the application is debugging.
-            epeExtensions.Enabled = Not Application.DebugActive 'DGE-11071
+            epeExtensions.Enabled = Not Application.DebugActive
             InitializeComboBox()
         End If
 

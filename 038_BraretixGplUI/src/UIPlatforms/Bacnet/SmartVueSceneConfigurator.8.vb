@@ -77,7 +77,7 @@ Namespace UIPlatforms.Bacnet
 
       End If
 
-      'PLX-2516 In case of textboxnumerical (numerical without progress bar), selector registers are not authorized.
+      'In case of textboxnumerical (numerical without progress bar), selector registers are not authorized.
       'For reading-only scene, selector registers are displayed to keep the UI intituve.
       epeSceneRegisters.DisplayMode =
         IIf(scene.SceneType = SmartVueSceneType.ReadOnly, PropertyEditorDisplayMode.Readonly, PropertyEditorDisplayMode.Standard)

@@ -197,7 +197,7 @@ Namespace UIPlatforms.Common
             Catch ex As ExternalException
                 ErrorManager.LogError(ex, "Clipboard already in use. ") ' Continue 
 
-                ' MVI-46956, clipboard operations can fail depending on the machine configuration
+                ' Clipboard operations can fail depending on the machine configuration
                 ' Just ignore the error, it is not a vital to define or change what was or is inside the clipboard
 
             End Try
@@ -441,7 +441,7 @@ Namespace UIPlatforms.Common
                             Case TypeOf var Is VariableGroup
 
                                 ' From the OG code
-                                ' Can only bind if the variable group is BindingEnabled (MVI-47188) 
+                                ' Can only bind if the variable group is BindingEnabled 
                                 ' If not binding enabled, check if child variable groups are binding enabled
                                 If CType(var, VariableGroup).BindingEnabled.Value Then
 
@@ -479,7 +479,7 @@ Namespace UIPlatforms.Common
                     Sub(selectedVariableComponents As List(Of IVariableComponent))
 
                         ' From the OG code
-                        ' Can only bind if the variable group is BindingEnabled (MVI-47188) 
+                        ' Can only bind if the variable group is BindingEnabled 
                         ' Can only bind if the Variable member is a VariableGroup
 
                         ' Apply this only to the selected VariableGroup.

@@ -539,7 +539,7 @@ Namespace Network.Data.MBus
                 ' character is padded to two, so "5" and "a3" give "05A3". Empty or longer texts
                 ' are appended unchanged.
                 For Each vifeElpsNode As XmlNode In node.SelectNodes("Vife/Byte")
-                    ' Bug #68902, need 2 character by byte instead of 1.
+                    ' Need 2 character by byte instead of 1.
                     If vifeElpsNode.InnerText.Count = 1 Then
                         ' Add extra char 0 
                         ObjectToRead.VIFE &= "0"

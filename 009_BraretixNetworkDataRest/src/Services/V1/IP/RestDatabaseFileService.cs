@@ -116,17 +116,17 @@ namespace Braretix.Network.Data.Rest.Services.V1.IP
         {
             return new char[]
             {
-                '\'', // NOE-225 ' not supported in DB repository
-                '"', // NOE-225 " not supported in DB repository
-                '/', // used for file search, Prohibited characters #550
-                '\\', // used for file read, Prohibited characters #550
-                ':', // #628
+                '\'', // ' not supported in DB repository
+                '"', // " not supported in DB repository
+                '/', // used for file search, Prohibited characters
+                '\\', // used for file read, Prohibited characters
+                ':',
                 '*', // not supported by EcyTool
                 '?', // not supported by EcyTool
                 '<', // not supported by EcyTool
                 '>', // not supported by EcyTool
                 '|', // not supported by EcyTool
-                '-', // - is not supported in DB repository NOE-376
+                '-', // - is not supported in DB repository
             };
         }
     }

@@ -86,7 +86,7 @@ Namespace Compilation.NeuronChip.Tasks
 			' signal type 0 and interpretation 5 in a metric project, and 0 otherwise or when no
 			' resource exists.
 			For i As Integer = 0 To 15
-				' TFS 24501 : now based on the object actual usage
+				' Now based on the object actual usage
 				Dim config As ResourceUsageInfo = project.ResourceManager.GetResourceInfo(GetType(NeuronChipHardwareInput), i)
 				If config IsNot Nothing Then
 					' Check that resource is in voltage mode.

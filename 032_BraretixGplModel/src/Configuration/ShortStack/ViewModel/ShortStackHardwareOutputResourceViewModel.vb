@@ -337,7 +337,7 @@ Namespace Configuration.ShortStack.ViewModel
             ' reports, and the other is shown read-only in the grid.
             Me.AddViewModelPropertyWithReference(Nothing, New CustomGenericProperty(Of String)(Me, "NetworkVariableTypeName", AddressOf Me.GetNetworkVariableTypeName))
 
-            ' #Bug 2032 Freeze units change for property depending on measurement system.
+            ' Freeze units change for property depending on measurement system.
             Me.Minimum.FreezeUnits = True
             Me.Maximum.FreezeUnits = True
             Me.WarmUpTime.FreezeUnits = True
@@ -380,7 +380,6 @@ Namespace Configuration.ShortStack.ViewModel
         ''' <param name="sender">The modified model resource sending the message.</param>
         ''' <param name="e">The event that occurred.</param>
         Protected Overrides Sub OnModelResourcePropertyChanged(ByVal sender As Object, ByVal e As System.ComponentModel.PropertyChangedEventArgs)
-            '+ Jira id 1921
             '   Add handling of resource format change.
             '   [Begin]
             MyBase.OnModelResourcePropertyChanged(sender, e)
@@ -411,7 +410,6 @@ Namespace Configuration.ShortStack.ViewModel
             End Select
         End Sub
         '   [End]
-        '- Jira id 1921
 
         Private Sub UpdateNetworkNameStatus()
             ' The names are editable only when naming is manual. The value is read from the model
@@ -589,7 +587,7 @@ Namespace Configuration.ShortStack.ViewModel
                 ' Every enum member the resource supports is offered except Floating. Floating can
                 ' only appear through the read-only branch above.
                 For Each releaseLevel As OutputSignalType In [Enum].GetValues(GetType(OutputSignalType))
-                    If DirectCast(Me.ModelResource, ShortStackHardwareOutputResource).SupportsSignalType(releaseLevel) AndAlso releaseLevel <> OutputSignalType.Floating Then 'Bug 1025 '+ Jira id 1040
+                    If DirectCast(Me.ModelResource, ShortStackHardwareOutputResource).SupportsSignalType(releaseLevel) AndAlso releaseLevel <> OutputSignalType.Floating Then
                         members.Add(New PropertyEnumMember(releaseLevel, EnumTools.GetEnumMemberDescription(GetType(OutputSignalType), releaseLevel)))
                     End If
                 Next
@@ -700,7 +698,6 @@ Namespace Configuration.ShortStack.ViewModel
         ''' Update the custom enum provider attributes of the Default property depending on the given actions.
         ''' </summary>
         Private Sub UpdateDefaultCustomEnumProvider(ByVal action As ConfigurationAction)
-            'Begin Modify for bug 1584
             For Each customEnumAttribute In Me.Default.GetAttributes(Of CustomEnumProviderAttribute)(False)
                 ' Only the provider this class adds is removed, matched by name, so any other
                 ' CustomEnumProviderAttribute on Default is kept. The string must match the name
@@ -719,7 +716,6 @@ Namespace Configuration.ShortStack.ViewModel
                         Me.Default.AddAttribute(New CustomEnumProviderAttribute("OnQueryDefaultValueMembersForDigital", False, True)) 'apply custom enum provider for the digital 
                 End Select
             End If
-            'End Modify for bug 1584
         End Sub
 
         ''' <summary>
@@ -804,7 +800,7 @@ Namespace Configuration.ShortStack.ViewModel
         ''' Return the enum members corresponding to the resource format.
         ''' </summary>
         Private Function OnQueryDefaultValueMembersForDigital(prop As ObjectProperty) As List(Of PropertyEnumMember)
-            Return ShortStackEnumHelper.GetResourceFormatPropertyEnumMembers(Me.ModelResource.ResourceFormat, ViewModelManager.Project, True) '+ Jira id 1047
+            Return ShortStackEnumHelper.GetResourceFormatPropertyEnumMembers(Me.ModelResource.ResourceFormat, ViewModelManager.Project, True)
         End Function
 
 

@@ -165,7 +165,7 @@ Namespace Shapes.Blocks.IP
          Me.InputPorts.Add(New InputPort(Me, "Priority", PortType.Digital, False, 1))
          Me.InputPorts.Add(New InputPort(Me, "TriggerBroadcast", PortType.Digital, False, 3))
          Me.InputPorts.Add(New InputPort(Me, "TriggerTrendLog", PortType.Digital, False, 4))
-         Me.InputPorts.Add(New InputPort(Me, "AlarmInhibit", PortType.Digital, False, 5)) '#35500
+         Me.InputPorts.Add(New InputPort(Me, "AlarmInhibit", PortType.Digital, False, 5))
 
          Me.OutputPorts.Add(New OutputPort(Me, "Output", PortType.Digital, False))
          Me.OutputPorts.Add(New OutputPort(Me, "Number", PortType.Digital))
@@ -190,7 +190,7 @@ Namespace Shapes.Blocks.IP
          Me.TriggerBroadcastInput.SetProgramOnly(True)
          Me.TriggerTrendLogInput.Visible = False
          Me.TriggerTrendLogInput.SetProgramOnly(True)
-         Me.AlarmInhibitInput.Visible = False '#35500
+         Me.AlarmInhibitInput.Visible = False
       End Sub
 
       ''' <summary>
@@ -215,7 +215,7 @@ Namespace Shapes.Blocks.IP
       End Sub 'DeattachFromResource
 
       Protected Overridable Sub UpdateContent(ByVal resource As Configuration.ConfigurableResource) Implements IResourceDrivenContent.UpdateContent
-         ' Update ports Visibility '#34603 
+         ' Update ports Visibility
          Dim bacnetResource As BacnetIPObjectValueResource = CType(resource, BacnetIPObjectValueResource)
          If bacnetResource IsNot Nothing Then
             ' Broadcast can be triggered from the diagram only when a broadcast mode is set.

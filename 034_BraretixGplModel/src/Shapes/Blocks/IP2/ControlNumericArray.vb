@@ -12,7 +12,7 @@ Namespace Shapes.Blocks.IP2
 	''' Represents an IP2 control numeric array block.
 	''' </summary>
 	''' <remarks>
-	''' 	Created	18/08/2015 - Refs #1678
+	''' 	Created	18/08/2015
 	''' </remarks>
 	''' 
 	<Serializable()>
@@ -85,7 +85,7 @@ Namespace Shapes.Blocks.IP2
 		''' Gets the use of dynamic port creation.
 		''' </summary>
 		''' <remarks>
-		'''     Created	02/04/2014 - VER-139
+		'''     Created	02/04/2014
 		''' </remarks>
 		Public ReadOnly Property UseDynamicPortCreation() As Boolean Implements IDynamicIOBlock.UseDynamicPortCreation
 			Get
@@ -98,7 +98,7 @@ Namespace Shapes.Blocks.IP2
 		''' Gets this instance's category.
 		''' </summary>
 		''' <remarks>
-		''' 	8/18/2015 - Refs #1678
+		''' 	8/18/2015
 		''' </remarks>
 		Public Overrides ReadOnly Property Category() As BlockCategory
 			Get
@@ -111,8 +111,8 @@ Namespace Shapes.Blocks.IP2
 		''' </summary>
 		''' <value>The LimitedResourceProperty containing the Index.</value>
 		''' <remarks>
-		''' 	Created	18/08/2015 - Refs #1678
-		'''     1/18/2018 - Refs #3301 - Convert to Flexible resource
+		''' 	Created	18/08/2015
+		'''     1/18/2018 - Convert to Flexible resource
 		''' </remarks>
 		Public ReadOnly Property IndexProperty() As LimitedResourceProperty Implements ILimitedResource.IndexProperty
 			Get
@@ -127,7 +127,7 @@ Namespace Shapes.Blocks.IP2
 		''' </summary>
 		''' <value>An Integer.</value>
 		''' <remarks>
-		''' 	Created	02/04/2014 - VER-139
+		''' 	Created	02/04/2014
 		''' </remarks>
 		Public Property Index() As Integer Implements ILimitedResource.Index
 			Get
@@ -142,7 +142,7 @@ Namespace Shapes.Blocks.IP2
 		''' Gets the Type of the Resource.
 		''' </summary>
 		''' <remarks>
-		''' 	Created	18/08/2015 - Refs #1678
+		''' 	Created	18/08/2015
 		''' </remarks>
 		Public ReadOnly Property ResourceType() As Type Implements ILimitedResource.ResourceType
 			Get
@@ -165,7 +165,7 @@ Namespace Shapes.Blocks.IP2
 		''' </summary>
 		''' <value>The OutputPort.</value>
 		''' <remarks>
-		''' 	Created	02/04/2014 - VER-139
+		''' 	Created	02/04/2014
 		''' </remarks>
 		<Browsable(False)>
 		Public ReadOnly Property NumberOutput As OutputPort
@@ -178,7 +178,7 @@ Namespace Shapes.Blocks.IP2
 		''' Initializes a new instance of the Braretix.Gpl.Model.Shapes.Blocks.IP2.IP2ControlNumericArray class.
 		''' </summary>
 		''' <remarks>
-		''' 	Created	02/04/2014 - VER-139
+		''' 	Created	02/04/2014
 		''' </remarks>
 		Public Sub New()
 			' No ports are created here; they appear only once UpdateContent receives a resource.
@@ -190,7 +190,7 @@ Namespace Shapes.Blocks.IP2
 		''' Initializes a new instance of the Braretix.Gpl.Model.Shapes.Blocks.IP2.IP2ControlNumericArray class.
 		''' </summary>
 		''' <remarks>
-		''' 	Created	02/04/2014 - VER-139
+		''' 	Created	02/04/2014
 		''' </remarks>
 		Protected Sub New(ByVal info As SerializationInfo, ByVal context As StreamingContext)
 			MyBase.New(info, context)
@@ -200,9 +200,9 @@ Namespace Shapes.Blocks.IP2
 		''' Creates the properties.
 		''' </summary>
 		''' <remarks>
-		''' 	Created	02/04/2014 - VER-139
-		'''     12/13/2017 - Refs #3779 - Project reconfiguration
-		'''     1/18/2018 - Refs #3301 - Convert to Flexible resource
+		''' 	Created	02/04/2014
+		'''     12/13/2017 - Project reconfiguration
+		'''     1/18/2018 - Convert to Flexible resource
 		''' </remarks>
 		Protected Overrides Sub CreateProperties()
 			MyBase.CreateProperties()
@@ -215,8 +215,8 @@ Namespace Shapes.Blocks.IP2
 		''' </summary>
 		''' <returns>The cloned control table.</returns>
 		''' <remarks>
-		''' 	Created	02/04/2014 - VER-139
-		'''     12/13/2017 - Refs #3779 - Project reconfiguration
+		''' 	Created	02/04/2014
+		'''     12/13/2017 - Project reconfiguration
 		''' </remarks>
 		Public Overrides Function Clone() As Shape
 			' A fresh instance plus copied shape properties; the non-serialized fields start from
@@ -232,7 +232,7 @@ Namespace Shapes.Blocks.IP2
 		''' </summary>
 		''' <returns>The image representing the block.</returns>
 		''' <remarks>
-		'''     Created    	02/04/2014 - VER-139
+		'''     Created    	02/04/2014
 		'''      </remarks>
 		Protected Overrides Function InternalGetImage() As Image
 			Return GetBlockImage("Array")
@@ -243,9 +243,9 @@ Namespace Shapes.Blocks.IP2
 		''' </summary>
 		''' <param name="resource">The referenced resource.</param>
 		''' <remarks>
-		''' 	11/01/2017 - Created - Refs #3301
-		'''     1/18/2018 - Refs #3301 - Convert to Flexible resource
-		'''     1/22/2018 - Refs #3467 - Release the associated resource
+		''' 	11/01/2017 - Created
+		'''     1/18/2018 - Convert to Flexible resource
+		'''     1/22/2018 - Release the associated resource
 		''' </remarks>
 		Public Sub DeattachFromResource(resource As Configuration.ConfigurableResource) Implements IResourceDrivenContent.DeattachFromResource
 
@@ -264,7 +264,7 @@ Namespace Shapes.Blocks.IP2
 		''' </summary>
 		''' <param name="resource">The resource.</param>
 		''' <remarks>
-		''' 	Created	02/04/2018 - refs #3301 - Controls
+		''' 	Created	02/04/2018 - Controls
 		''' </remarks>
 		Public Sub UpdateContent(resource As Configuration.ConfigurableResource) Implements IResourceDrivenContent.UpdateContent
 			' DirectCast throws if resource is of another type; Nothing clears all ports without
@@ -278,8 +278,8 @@ Namespace Shapes.Blocks.IP2
 		''' <param name="resource">The ControlNumericArray resource used to create input and output ports..</param>
 		''' <remarks>
 		'''     Created	08/01/2014
-		'''     1/18/2018 - Refs #3301 - Convert to Flexible resource
-		'''     1/22/2018 - Refs #3467 - Restore connections to the ports.
+		'''     1/18/2018 - Convert to Flexible resource
+		'''     1/22/2018 - Restore connections to the ports.
 		''' </remarks>
 		Private Sub CreatePorts(ByVal resource As IP2ControlNumericArrayResource)
 			Dim state As BlockState
@@ -340,7 +340,7 @@ Namespace Shapes.Blocks.IP2
 	''' Represents an IP2 block that takes an array as input and sorts it according to a specified indirect order table.
 	''' </summary>
 	''' <remarks>
-	''' 	02/03/2018 - Created - Refs#3883
+	''' 	02/03/2018 - Created
 	''' </remarks>
 	''' 
 	<Serializable()>
@@ -357,7 +357,7 @@ Namespace Shapes.Blocks.IP2
 		''' Defines the name of the Index property.
 		''' </summary>
 		''' <remarks>
-		'''    02/04/2018 - Created - Refs#3883
+		'''    02/04/2018 - Created
 		''' </remarks>
 		Public Const IndexPropertyName As String = "Index"
 
@@ -365,7 +365,7 @@ Namespace Shapes.Blocks.IP2
 		''' Defines the name of the ArrayIndex property.
 		''' </summary>
 		''' <remarks>
-		'''    02/04/2018 - Created - Refs#3883
+		'''    02/04/2018 - Created
 		''' </remarks>
 		Public Const ArrayIndexPropertyName As String = "ArrayIndex"
 
@@ -373,7 +373,7 @@ Namespace Shapes.Blocks.IP2
 		''' Defines the prefix used for the name of the output ports (the ports are suffixed by their index in the array).
 		''' </summary>
 		''' <remarks>
-		'''    02/04/2018 - Created - Refs#3883
+		'''    02/04/2018 - Created
 		''' </remarks>
 		Public Const OutputPortNamePrefix As String = "Output"
 
@@ -403,7 +403,7 @@ Namespace Shapes.Blocks.IP2
 		''' Gets the programmatic name of the block.
 		''' </summary>
 		''' <remarks>
-		'''     02/04/2018 - Refs #3883 - Controls
+		'''     02/04/2018 - Controls
 		''' </remarks>
 		Public Overrides ReadOnly Property ProgrammaticName() As String
 			Get
@@ -420,7 +420,7 @@ Namespace Shapes.Blocks.IP2
 		''' Gets the use of dynamic port creation.
 		''' </summary>
 		''' <remarks>
-		''' 02/04/2014 - VER-139
+		''' 02/04/2014
 		''' </remarks>
 		Public ReadOnly Property UseDynamicPortCreation() As Boolean Implements IDynamicIOBlock.UseDynamicPortCreation
 			Get
@@ -432,7 +432,7 @@ Namespace Shapes.Blocks.IP2
 		''' Gets this instance's category.
 		''' </summary>
 		''' <remarks>
-		''' 	02/04/2014 - Refs#3883
+		''' 	02/04/2014
 		''' </remarks>
 		Public Overrides ReadOnly Property Category() As BlockCategory
 			Get
@@ -446,7 +446,7 @@ Namespace Shapes.Blocks.IP2
 		''' </summary>
 		''' <value>The LimitedResourceProperty containing the Index.</value>
 		''' <remarks>
-		''' 	02/04/2014 - Refs#3883
+		''' 	02/04/2014
 		''' </remarks>
 		Public ReadOnly Property IndexProperty() As LimitedResourceProperty Implements ILimitedResource.IndexProperty
 			Get
@@ -459,7 +459,7 @@ Namespace Shapes.Blocks.IP2
 		''' </summary>
 		''' <value>An Integer.</value>
 		''' <remarks>
-		''' 	02/04/2014 - Refs#3883
+		''' 	02/04/2014
 		''' </remarks>
 		Public Property Index() As Integer Implements ILimitedResource.Index
 			Get
@@ -474,7 +474,7 @@ Namespace Shapes.Blocks.IP2
 		''' Gets the Type of the Resource.
 		''' </summary>
 		''' <remarks>
-		''' 	02/04/2014 - Refs#3883
+		''' 	02/04/2014
 		''' </remarks>
 		Public ReadOnly Property ResourceType() As Type Implements ILimitedResource.ResourceType
 			Get
@@ -518,7 +518,7 @@ Namespace Shapes.Blocks.IP2
 		''' </summary>
 		''' <value>The InputPort.</value>
 		''' <remarks>
-		''' 	02/04/2018 - Created - Refs#3883
+		''' 	02/04/2018 - Created
 		''' </remarks>
 		<Browsable(False)>
 		Public ReadOnly Property OrderInput() As InputPort
@@ -537,7 +537,7 @@ Namespace Shapes.Blocks.IP2
 
 		''' <summary>
 		''' Initializes a new instance of the Braretix.Gpl.Model.Shapes.Blocks.IP2.IP2SortControlNumericArray class.
-		'''    02/04/2014 - Refs#3883
+		'''    02/04/2014
 		''' </summary>
 		Public Sub New()
 			' The Order input does not depend on the resource, so it exists before any resource is
@@ -548,7 +548,7 @@ Namespace Shapes.Blocks.IP2
 
 		''' <summary>
 		''' Initializes a new instance of the <see cref="IP2SortControlNumericArray"/> class.
-		'''   Created    02/04/2014 - Refs#3883
+		'''   Created    02/04/2014
 		''' </summary>
 		Protected Sub New(ByVal info As SerializationInfo, ByVal context As StreamingContext)
 			MyBase.New(info, context)
@@ -560,7 +560,7 @@ Namespace Shapes.Blocks.IP2
 		''' Creates the properties.
 		''' </summary>
 		''' <remarks>
-		''' 	02/04/2014 - Refs#3883
+		''' 	02/04/2014
 		''' </remarks>
 		Protected Overrides Sub CreateProperties()
 			MyBase.CreateProperties()
@@ -573,7 +573,7 @@ Namespace Shapes.Blocks.IP2
 		''' Create the ports.
 		''' </summary>
 		''' <remarks>
-		''' 	02/04/2014 - Refs#3883
+		''' 	02/04/2014
 		''' </remarks>
 		Private Sub CreatePorts()
 			CreateInputPorts()
@@ -583,7 +583,7 @@ Namespace Shapes.Blocks.IP2
 		''' Creates the input ports.
 		''' </summary>
 		''' <remarks>
-		''' 	02/04/2014 - Refs#3883
+		''' 	02/04/2014
 		''' </remarks>
 		Private Sub CreateInputPorts()
 			InputPorts.Add(New InputPort(Me, "Order", PortType.Numeric, True))
@@ -596,7 +596,7 @@ Namespace Shapes.Blocks.IP2
 		''' <param name="oldValue">The old value.</param>
 		''' <param name="newValue">The new value.</param>
 		''' <remarks>
-		''' 	02/04/2014 - Refs#3883
+		''' 	02/04/2014
 		''' </remarks>
 		Protected Overrides Sub OnPropertyChanged(ByVal prop As ShapeProperty, ByVal oldValue As Object, ByVal newValue As Object)
 			MyBase.OnPropertyChanged(prop, oldValue, newValue)
@@ -621,7 +621,7 @@ Namespace Shapes.Blocks.IP2
 		''' <param name="oldValue">The old value.</param>
 		''' <param name="newValue">The new value.</param>
 		''' <remarks>
-		''' 	02/04/2014 - Refs#3883
+		''' 	02/04/2014
 		''' </remarks>
 		Private Sub OnIndexPropertyChanged(ByVal prop As ShapeProperty, ByVal oldValue As Object, ByVal newValue As Object)
 
@@ -651,7 +651,7 @@ Namespace Shapes.Blocks.IP2
 		''' <param name="oldValue">The old value.</param>
 		''' <param name="newValue">The new value.</param>
 		''' <remarks>
-		''' 	02/04/2014 - Refs#3883
+		''' 	02/04/2014
 		''' </remarks>
 		Private Sub OnArrayIndexPropertyChanged(ByVal prop As ShapeProperty, ByVal oldValue As Object, ByVal newValue As Object)
 
@@ -665,7 +665,7 @@ Namespace Shapes.Blocks.IP2
 		''' <param name="sender">The changing resource.</param>
 		''' <param name="e">The changing property.</param>
 		''' <remarks>
-		''' 	02/04/2014 - Refs#3883
+		''' 	02/04/2014
 		''' </remarks>
 		Private Sub OnResourcePropertyChanged(sender As Object, e As Configuration.ResourcePropertyChangedEventArgs)
 
@@ -686,7 +686,7 @@ Namespace Shapes.Blocks.IP2
 		''' Updates the resource array value from the array index value and resource value
 		''' </summary>
 		''' <remarks>
-		''' 	Created	02/04/2014 - Refs#3883
+		''' 	Created	02/04/2014
 		''' </remarks>
 		Private Sub UpdateResourceArrayFromArrayIndex()
 
@@ -706,7 +706,7 @@ Namespace Shapes.Blocks.IP2
 		''' Updates the array index value from the resource array value.
 		''' </summary>
 		''' <remarks>
-		''' 	Created	02/04/2014 - Refs#3883
+		''' 	Created	02/04/2014
 		''' </remarks>
 		Private Sub UpdateArrayIndexFromResourceArray()
 
@@ -729,7 +729,7 @@ Namespace Shapes.Blocks.IP2
 		''' </summary>
 		''' <returns>The cloned control table.</returns>
 		''' <remarks>
-		''' 	02/04/2014 - Refs#3883
+		''' 	02/04/2014
 		''' </remarks>
 		Public Overrides Function Clone() As Shape
 			Dim clonedShape As New IP2SortControlNumericArray()
@@ -743,7 +743,7 @@ Namespace Shapes.Blocks.IP2
 		''' </summary>
 		''' <returns>The image representing the block.</returns>
 		''' <remarks>
-		'''     02/04/2014 - Refs#3883
+		'''     02/04/2014
 		'''      </remarks>
 		Protected Overrides Function InternalGetImage() As Image
 			Return GetBlockImage("Array")
@@ -755,7 +755,7 @@ Namespace Shapes.Blocks.IP2
 		''' </summary>
 		''' <param name="resource">The referenced resource.</param>
 		''' <remarks>
-		''' 	02/04/2014 - Refs#3883
+		''' 	02/04/2014
 		''' 		 </remarks>
 		Public Sub DeattachFromResource(resource As Configuration.ConfigurableResource) Implements IResourceDrivenContent.DeattachFromResource
 
@@ -775,7 +775,7 @@ Namespace Shapes.Blocks.IP2
 		''' </summary>
 		''' <param name="resource">The resource.</param>
 		''' <remarks>
-		''' 	02/04/2014 - Created - Refs#3883
+		''' 	02/04/2014 - Created
 		''' </remarks>
 		Public Sub UpdateContent(resource As Configuration.ConfigurableResource) Implements IResourceDrivenContent.UpdateContent
 			' DirectCast throws if resource is of another type; Nothing clears the outputs without
@@ -789,7 +789,7 @@ Namespace Shapes.Blocks.IP2
 		''' </summary>
 		''' <param name="resource">The ControlNumericArray resource used to create input and output ports..</param>
 		''' <remarks>
-		'''     Created	02/04/2018 - Refs#3883
+		'''     Created	02/04/2018
 		'''      </remarks>
 		Private Sub CreateOutputPorts(ByVal resource As IP2SortControlNumericArrayResource)
 			Dim state As BlockState
@@ -860,7 +860,7 @@ Namespace Shapes.Blocks.IP2
 		''' </summary>
 		''' <remarks>
 		'''    Created 15/04/2014
-		'''    12/13/2017 - Refs #3779 - Project reconfiguration
+		'''    12/13/2017 - Project reconfiguration
 		''' </remarks>
 		Private m_PropertyName As String
 

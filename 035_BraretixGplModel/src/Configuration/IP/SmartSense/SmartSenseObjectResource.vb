@@ -53,7 +53,7 @@ Namespace Configuration.IP.SmartSense
 
 #Region "Fields"
 
-        ' TR #22490 - disable the OnPropertyChanged logic if ResourceFormat is set from already changed units.
+        ' Disable the OnPropertyChanged logic if ResourceFormat is set from already changed units.
         <NonSerialized>
         Dim m_ManualChange As Boolean
 

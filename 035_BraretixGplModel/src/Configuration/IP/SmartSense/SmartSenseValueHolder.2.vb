@@ -519,7 +519,6 @@ Namespace Configuration.IP.SmartSense
             If Not Me.ReferenceManagementEnabledProperty.Value OrElse Me.ValueManager Is Nothing Then
                 If Not containsChosenValue Then
                     If Me.ReferenceIndexProperty.Value <> UnspecifiedValueIndex Then
-                        'Fix for CTPE-942
                         returnList.Add(New PropertyEnumMember(Me.ReferenceIndexProperty.Value, " "))
                     Else
                         returnList.Add(New PropertyEnumMember(SmartSenseValueHolder.UnspecifiedValueIndex, "<No value>"))

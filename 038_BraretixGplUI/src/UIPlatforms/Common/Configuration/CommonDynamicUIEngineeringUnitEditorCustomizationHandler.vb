@@ -32,7 +32,6 @@ Namespace UIPlatforms.Common.Configuration
             'By convention, all property that are managed by the JACE use a maximum unit value of 500
             'It is allowed by the the property container (2000) but not it not allowed by the JACE.
             'This avoid the user getting an error when selecting wrong values and setting the property value.
-            'Refer to DCB-2448 for more information
             CType(editor, UnitPropertyEditor).MaximumUnitIdValue = 500
         End Sub
     End Class

@@ -421,7 +421,6 @@ Namespace UIPlatforms.ResourceViewers.NeuronChip
                 If Not String.IsNullOrEmpty(Me.Resource.Name) Then
                     Return Me.Resource.Name
                 Else
-                    ' Bug 350
                     ' Special case:
                     '   when a resource is a structure, the ValueField will be the structure and the name will be:
                     '   <source resource name>.<field name>

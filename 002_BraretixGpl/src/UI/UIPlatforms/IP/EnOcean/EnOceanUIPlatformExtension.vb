@@ -28,7 +28,7 @@ Public Class EnOceanUIPlatformExtension
 
     Public Overrides Sub CustomizeResourceTree(treeManager As IPResourceConfigurationManager, project As ProjectManager)
 
-        ' Workaround to prevent callback registration twice in case #55049
+        ' Workaround to prevent callback registration twice
         If (Not Me.Platform.Application.DevicePlatform.SupportsRequirement("Template:EnOceanDevice")) Then
             Return
         End If

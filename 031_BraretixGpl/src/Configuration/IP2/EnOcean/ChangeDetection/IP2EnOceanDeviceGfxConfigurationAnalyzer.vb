@@ -28,7 +28,7 @@ Namespace Configuration.IP2.EnOcean.ChangeDetection
             ' position.
             diffAnalyzer.Rules.Add(New JsonDiffKeyedCollectionRule(New JsonDiffRegExPath("\.points$")))
 
-            'BAC-16414: Default value of an EnOcean Point is always created. The value is stored on 6 digit, we lower the compare accuracy to avoid false positive.
+            'Default value of an EnOcean Point is always created. The value is stored on 6 digit, we lower the compare accuracy to avoid false positive.
             diffAnalyzer.Rules.Add(New JsonDiffFloatCompareRule(New JsonDiffRegExPath("\.points\..+\.default-value$"), 4))
             ' Offset, min range and max range use the same four-digit accuracy as the default
             ' value.

@@ -417,7 +417,7 @@ Public Class IP2EnOceanDeviceLearnManager
 
             Logger.Debug($"GetJobState ID={jobId}: {state.ToString}")
         Catch ex As Exception
-            '' Bug fix 34624 : simulate the job finished to exit device learning
+            '' Simulate the job finished to exit device learning
             state.Progress.Value = 100
             ' Any failure is reported as Finished at 100%, so the polling loop ends instead of
             ' retrying forever. A failed request therefore looks like a completed job.
