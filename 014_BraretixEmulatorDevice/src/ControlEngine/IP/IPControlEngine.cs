@@ -148,25 +148,25 @@ namespace Braretix.Emulator.Device.ControlEngine.IP
         {
             // Each entry takes 8 bytes: a 4-byte key, then a 4-byte float, in the converter's
             // default byte order. Three entries give 24 bytes.
-            MemoryStream e = new MemoryStream();
+            MemoryStream stream = new MemoryStream();
             foreach (KeyValuePair<int, float> value in values)
             {
-                byte[] data = BinaryConverter.GetBytes(value.Key);
-                byte[] value2 = BinaryConverter.GetBytes(value.Value);
-                e.Write(data, 0, 4);
-                e.Write(value2, 0, 4);
+                byte[] keyBytes = BinaryConverter.GetBytes(value.Key);
+                byte[] valueBytes = BinaryConverter.GetBytes(value.Value);
+                stream.Write(keyBytes, 0, 4);
+                stream.Write(valueBytes, 0, 4);
             }
 
             MemoryStream ms = new MemoryStream();
             // The snapshot is stored compressed, under the entry name program1.debug.
-            ZipCompressionTools.CompressStream( e, ms, "program1.debug" );
+            ZipCompressionTools.CompressStream( stream, ms, "program1.debug" );
 
             // Creating file in file system
             Emulator.GetService<FileSystemService>().WriteVirtualFile("bacnet/configuration/programs/program1.debug", ms.ToArray());
 
             ms.Dispose();
 
-            e.Dispose();
+            stream.Dispose();
         }
 
         protected override Single ReadResourceValue( Type resourceType, int index, int memoryElement )

@@ -205,29 +205,29 @@ namespace Braretix.Emulator.Device.ControlEngine.MSTP
 
         protected override void WriteDebugStream(SortedDictionary<int, float> values)
         {
-            MemoryStream e = new MemoryStream();
+            MemoryStream stream = new MemoryStream();
             // Header: two shorts, then an int payload length of Count*8 bytes. Five entries give a
             // length of 40.
-            byte[] data = BinaryConverter.GetBytes((short)364);
-            byte[] data2 = BinaryConverter.GetBytes((short)12);
-            byte[] data3 = BinaryConverter.GetBytes(values.Count * 8);
-            e.Write(data, 0, data.Length);
-            e.Write(data2, 0, data2.Length);
-            e.Write(data3, 0, data3.Length);
+            byte[] vendorIdBytes = BinaryConverter.GetBytes((short)VendorIdentifier.BraretixControls);
+            byte[] serviceNumberBytes = BinaryConverter.GetBytes((short)12);
+            byte[] lengthBytes = BinaryConverter.GetBytes(values.Count * 8);
+            stream.Write(vendorIdBytes, 0, vendorIdBytes.Length);
+            stream.Write(serviceNumberBytes, 0, serviceNumberBytes.Length);
+            stream.Write(lengthBytes, 0, lengthBytes.Length);
             foreach (KeyValuePair<int, float> value in values)
             {
                 // Keys are written big-endian, while the header and the float values use the
                 // converter's default byte order.
-                byte[] data4 = BinaryConverter.GetBytes(value.Key, Endianness.BigEndian);
-                byte[] value2 = BinaryConverter.GetBytes(value.Value);
-                e.Write(data4, 0, 4);
-                e.Write(value2, 0, 4);
+                byte[] keyBytes = BinaryConverter.GetBytes(value.Key, Endianness.BigEndian);
+                byte[] valueBytes = BinaryConverter.GetBytes(value.Value);
+                stream.Write(keyBytes, 0, 4);
+                stream.Write(valueBytes, 0, 4);
             }
 
             // Creating file in file system
-            Emulator.GetService<FileSystemService>().WriteVirtualFile("bacnet/unconfirmed-private-transfers.bin", e.ToArray());
+            Emulator.GetService<FileSystemService>().WriteVirtualFile("bacnet/unconfirmed-private-transfers.bin", stream.ToArray());
 
-            e.Dispose();
+            stream.Dispose();
         }
 
         /// <summary>
