@@ -155,12 +155,12 @@ namespace Braretix.Emulator.Device.Configuration.Common.IO
                     AsAnalogInput.LowLimit = Convert.ToSingle(configurationElement.Element("LowLimit")?.Value);
                     AsAnalogInput.Deadband = Convert.ToSingle(configurationElement.Element("DeadBand")?.Value);
                     AsAnalogInput.TimeDelay = Convert.ToUInt32(configurationElement.Element("TimeDelay")?.Value);
-                    NotifyType notificationClass;
+                    NotifyType notifyType;
                     // The notify type is read from its own NotifyType element and set only when
                     // the text parses, so an earlier value stays otherwise.
-                    if (Enum.TryParse(configurationElement.Element("NotifyType")?.Value, out notificationClass))
+                    if (Enum.TryParse(configurationElement.Element("NotifyType")?.Value, out notifyType))
                     {
-                        AsAnalogInput.NotifyType = notificationClass;
+                        AsAnalogInput.NotifyType = notifyType;
                     }
 
                     if (configurationElement.Element("EventEnable") != null)
@@ -183,10 +183,10 @@ namespace Braretix.Emulator.Device.Configuration.Common.IO
                     AsBinaryInput.EventDetectionEnable = Convert.ToBoolean(configurationElement.Element("EventDetectionEnable")?.Value);
 
                     AsBinaryInput.TimeDelay = Convert.ToUInt32(configurationElement.Element("TimeDelay")?.Value);
-                    NotifyType notificationClass;
-                    if (Enum.TryParse(configurationElement.Element("NotifyType")?.Value, out notificationClass))
+                    NotifyType notifyType;
+                    if (Enum.TryParse(configurationElement.Element("NotifyType")?.Value, out notifyType))
                     {
-                        AsBinaryInput.NotifyType = notificationClass;
+                        AsBinaryInput.NotifyType = notifyType;
                     }
 
                     BinaryPV alarmValue;
@@ -227,10 +227,10 @@ namespace Braretix.Emulator.Device.Configuration.Common.IO
                     AsMultiStateInput.EventDetectionEnable = Convert.ToBoolean(configurationElement.Element("EventDetectionEnable")?.Value);
 
                     AsMultiStateInput.TimeDelay = Convert.ToUInt32(configurationElement.Element("TimeDelay")?.Value);
-                    NotifyType notificationClass;
-                    if (Enum.TryParse(configurationElement.Element("NotifyType")?.Value, out notificationClass))
+                    NotifyType notifyType;
+                    if (Enum.TryParse(configurationElement.Element("NotifyType")?.Value, out notifyType))
                     {
-                        AsMultiStateInput.NotifyType = notificationClass;
+                        AsMultiStateInput.NotifyType = notifyType;
                     }
 
                     if (configurationElement.Element("AlarmValues") != null)
