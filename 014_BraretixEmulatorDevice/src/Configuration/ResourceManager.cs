@@ -378,7 +378,7 @@ namespace Braretix.Emulator.Device.Configuration
         {
             try
             {
-                // bug 20735 - We need to assure we have a second try in case file is locked for something or someone else.
+                // We need to assure we have a second try in case file is locked for something or someone else.
                 UnlockFile(filePath);
 
                 Tuple<Resource, bool> updateResult = this.CreateOrUpdateResource(filePath);

@@ -133,7 +133,7 @@ namespace Braretix.Emulator.Device.Configuration.Common
             if (Commandable.Value == false)
             {
                 priority = 1;
-                priorityArrayProp.Priorities[priority - 1].Real = (float)float.NaN;
+                priorityArrayProp.Priorities[priority - 1].Real = float.NaN;
             }
             else
             {

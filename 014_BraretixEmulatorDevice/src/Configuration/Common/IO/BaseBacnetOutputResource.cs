@@ -235,8 +235,7 @@ namespace Braretix.Emulator.Device.Configuration.Common.IO
                         var priorityArray = (StandardObject.Properties.GetPropertyFromIdentifier(PropertyIdentifier.PriorityArray).Value as PriorityArray);
                         var priorityArrayValue = priorityArray?.GetEffectiveValue();
                         var analogValue = (StandardObject.Properties.GetPropertyFromIdentifier(PropertyIdentifier.PresentValue).Value);
-                        var retVal = Convert.ToSingle(priorityArrayValue != null ? priorityArrayValue : analogValue);
-                        return retVal;
+                        return Convert.ToSingle(priorityArrayValue != null ? priorityArrayValue : analogValue);
                     }
                     // NaN signals that no BACnet object backs this resource.
                     return Single.NaN;
