@@ -168,12 +168,12 @@ namespace Braretix.Emulator.Device.Configuration.IP.Trending
         /// <summary> Second chane resource configuration </summary>
         public void ConfigureSecondChance()
         {
-            var coo = StandardObject.LogDeviceObjectProperty.ObjectIdentifier;
+            var loggedObjectIdentifier = StandardObject.LogDeviceObjectProperty.ObjectIdentifier;
             // Once configured, further second-chance passes are ignored until UpdateConfiguration
             // resets the flag.
             if (IsTrendConfigured)
             {
-                LoggingProvider.Bacnet.Debug($"** NOTICE ** Trend log is already configured from the resource {coo}");
+                LoggingProvider.Bacnet.Debug($"** NOTICE ** Trend log is already configured from the resource {loggedObjectIdentifier}");
                 return;
             }
             // Old timer and COV subscriptions are removed first so reconfiguration never leaves
@@ -185,21 +185,21 @@ namespace Braretix.Emulator.Device.Configuration.IP.Trending
             }
             // When the target object changes, data recorded for the old target is cleared before
             // switching.
-            if (TargetResource != null && TargetResource.AsBacnetResource.StandardObject.ObjectIdentifier != coo)
+            if (TargetResource != null && TargetResource.AsBacnetResource.StandardObject.ObjectIdentifier != loggedObjectIdentifier)
             {
-                LoggingProvider.Bacnet.Warn($"Trend log is reconfigured to a new different target {coo}. All old target {TargetResource.AsBacnetResource.StandardObject.ObjectIdentifier} trend log data will be cleaned");
+                LoggingProvider.Bacnet.Warn($"Trend log is reconfigured to a new different target {loggedObjectIdentifier}. All old target {TargetResource.AsBacnetResource.StandardObject.ObjectIdentifier} trend log data will be cleaned");
                 ClearTrendLogs();
-                SetupTargetResource(coo);
+                SetupTargetResource(loggedObjectIdentifier);
             }
             else if (TargetResource == null)
             {
-                SetupTargetResource(coo);
+                SetupTargetResource(loggedObjectIdentifier);
             }
             // A missing target leaves IsTrendConfigured false, so a later second-chance pass
             // retries the setup.
             if (TargetResource == null)
             {
-                LoggingProvider.Bacnet.Warn($"Trend log is not set completly because no resource could be found for {coo}. Only once the resource is configured then this trend will be reconfigured");
+                LoggingProvider.Bacnet.Warn($"Trend log is not set completly because no resource could be found for {loggedObjectIdentifier}. Only once the resource is configured then this trend will be reconfigured");
                 return;
             }
             if (LoggingType.Value == BacnetIPTrendLoggingType.Interval)
@@ -251,13 +251,13 @@ namespace Braretix.Emulator.Device.Configuration.IP.Trending
             {
                 return;
             }
-            var coo = StandardObject.LogDeviceObjectProperty.ObjectIdentifier;
+            var loggedObjectIdentifier = StandardObject.LogDeviceObjectProperty.ObjectIdentifier;
             // The target is looked up again each time instead of using TargetResource, so a target
             // configured later is still picked up here.
-            var targetRes = (ITrendable)Manager?.GetResource(coo.ObjectType, coo.InstanceId);
+            var targetRes = (ITrendable)Manager?.GetResource(loggedObjectIdentifier.ObjectType, loggedObjectIdentifier.InstanceId);
             if (targetRes == null)
             {
-                LoggingProvider.Bacnet.Warn($"Trend log is not set completly because no resource could be found for {coo}. Only once the resource is configured then this trend will start working properly");
+                LoggingProvider.Bacnet.Warn($"Trend log is not set completly because no resource could be found for {loggedObjectIdentifier}. Only once the resource is configured then this trend will start working properly");
                 return;
             }
             var record = targetRes.GetTrendLogSnapshot();
@@ -291,7 +291,7 @@ namespace Braretix.Emulator.Device.Configuration.IP.Trending
             if (LoggingProvider.Bacnet.IsTraceEnabled)
             {
                 var j = Newtonsoft.Json.JsonConvert.SerializeObject(record);
-                LoggingProvider.Bacnet.Trace($"New trend log record retreived on {coo}: {j}");
+                LoggingProvider.Bacnet.Trace($"New trend log record retreived on {loggedObjectIdentifier}: {j}");
             }
         }
 
