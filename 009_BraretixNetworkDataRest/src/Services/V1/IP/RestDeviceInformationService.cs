@@ -50,7 +50,7 @@ namespace Braretix.Network.Data.Rest.Services.V1.IP
         {
             get 
             {
-				((ISupportCaching)this).Refresh();
+				this.Refresh();
 				// Callers get an empty string instead of null when the device reports no
 				// controller name.
 				if (m_DeviceName != null)
@@ -65,7 +65,7 @@ namespace Braretix.Network.Data.Rest.Services.V1.IP
         {
             get 
             {
-                ((ISupportCaching)this).Refresh();
+                this.Refresh();
                 return m_ModelName;
             }
         }
@@ -75,7 +75,7 @@ namespace Braretix.Network.Data.Rest.Services.V1.IP
         {
             get
             {
-                ((ISupportCaching)this).Refresh();
+                this.Refresh();
                 return m_ModelId;
             }
         }
@@ -84,7 +84,7 @@ namespace Braretix.Network.Data.Rest.Services.V1.IP
 		public string HostId
 		{
 			// This getter refreshes the cached information before returning HostId.
-			get { ((ISupportCaching)this).Refresh(); return m_HostId; }
+			get { this.Refresh(); return m_HostId; }
 		}
 
 		///<inheritdoc/>
@@ -92,7 +92,7 @@ namespace Braretix.Network.Data.Rest.Services.V1.IP
         {
             get
             {
-                ((ISupportCaching)this).Refresh();
+                this.Refresh();
                 return m_SoftwareVersion;
             }
         }
@@ -115,7 +115,7 @@ namespace Braretix.Network.Data.Rest.Services.V1.IP
         {
             get
             {
-				((ISupportCaching)this).Refresh();
+				this.Refresh();
                 return m_MacAddress; 
             }
         }
@@ -125,7 +125,7 @@ namespace Braretix.Network.Data.Rest.Services.V1.IP
         {
             get
             {
-                ((ISupportCaching)this).Refresh();
+                this.Refresh();
                 return m_IPAddress; 
             }
         }
@@ -147,7 +147,7 @@ namespace Braretix.Network.Data.Rest.Services.V1.IP
 		{
 			get
 			{
-				((ISupportCaching)this).Refresh();
+				this.Refresh();
 				return m_IPAddressUsb1;
 			}
 		}
@@ -159,7 +159,7 @@ namespace Braretix.Network.Data.Rest.Services.V1.IP
 			{
 				// The list is created at construction and only cleared after that, so the cached
 				// information is refreshed here instead of testing the field for null.
-				((ISupportCaching)this).Refresh();
+				this.Refresh();
 				return m_DeviceExtensions;
 			}
 		}

@@ -194,7 +194,7 @@ namespace Braretix.Network.Data.Rest.Services.V1.Lon
             }
 
             // Perform init
-            m_RootField.SetOwnerEntity((ILonDataObject)this);
+            m_RootField.SetOwnerEntity(this);
 
             // Perform final init
             m_Format = Format;
