@@ -115,13 +115,13 @@ Partial Public Class Main
         Dim ButtonTool59 As Infragistics.Win.UltraWinToolbars.ButtonTool = New Infragistics.Win.UltraWinToolbars.ButtonTool("About")
         Dim Appearance47 As Infragistics.Win.Appearance = New Infragistics.Win.Appearance
         Dim PopupMenuTool19 As Infragistics.Win.UltraWinToolbars.PopupMenuTool = New Infragistics.Win.UltraWinToolbars.PopupMenuTool("View")
-        Dim ButtonTool6X As Infragistics.Win.UltraWinToolbars.ButtonTool = New Infragistics.Win.UltraWinToolbars.ButtonTool("ProjectExplorer")
+        Dim ViewMenuProjectExplorerButtonTool As Infragistics.Win.UltraWinToolbars.ButtonTool = New Infragistics.Win.UltraWinToolbars.ButtonTool("ProjectExplorer")
         Dim ButtonTool60 As Infragistics.Win.UltraWinToolbars.ButtonTool = New Infragistics.Win.UltraWinToolbars.ButtonTool("Properties")
         Dim ButtonTool61 As Infragistics.Win.UltraWinToolbars.ButtonTool = New Infragistics.Win.UltraWinToolbars.ButtonTool("ErrorList")
         Dim ButtonTool62 As Infragistics.Win.UltraWinToolbars.ButtonTool = New Infragistics.Win.UltraWinToolbars.ButtonTool("Statistics")
         Dim ButtonTool63 As Infragistics.Win.UltraWinToolbars.ButtonTool = New Infragistics.Win.UltraWinToolbars.ButtonTool("Toolbox")
-        Dim ButtonTool6XX As Infragistics.Win.UltraWinToolbars.ButtonTool = New Infragistics.Win.UltraWinToolbars.ButtonTool("ViewCodeLibrary")
-        Dim ButtonTool6XXX As Infragistics.Win.UltraWinToolbars.ButtonTool = New Infragistics.Win.UltraWinToolbars.ButtonTool("ResourcesViewer")
+        Dim ViewMenuViewCodeLibraryButtonTool As Infragistics.Win.UltraWinToolbars.ButtonTool = New Infragistics.Win.UltraWinToolbars.ButtonTool("ViewCodeLibrary")
+        Dim ViewMenuResourcesViewerButtonTool As Infragistics.Win.UltraWinToolbars.ButtonTool = New Infragistics.Win.UltraWinToolbars.ButtonTool("ResourcesViewer")
         Dim ButtonTool64 As Infragistics.Win.UltraWinToolbars.ButtonTool = New Infragistics.Win.UltraWinToolbars.ButtonTool("ViewOutput")
         Dim ButtonTool65 As Infragistics.Win.UltraWinToolbars.ButtonTool = New Infragistics.Win.UltraWinToolbars.ButtonTool("ViewMessageHistory")
         Dim PopupMenuTool20 As Infragistics.Win.UltraWinToolbars.PopupMenuTool = New Infragistics.Win.UltraWinToolbars.PopupMenuTool("ViewToolbars")
@@ -202,7 +202,7 @@ Partial Public Class Main
         Dim ButtonTool101 As Infragistics.Win.UltraWinToolbars.ButtonTool = New Infragistics.Win.UltraWinToolbars.ButtonTool("SendToDevice")
         Dim Appearance76 As Infragistics.Win.Appearance = New Infragistics.Win.Appearance
         Dim Appearance77 As Infragistics.Win.Appearance = New Infragistics.Win.Appearance
-        Dim PopupMenuTool3X2 As Infragistics.Win.UltraWinToolbars.PopupMenuTool = New Infragistics.Win.UltraWinToolbars.PopupMenuTool("Add")
+        Dim AddPopupMenuTool As Infragistics.Win.UltraWinToolbars.PopupMenuTool = New Infragistics.Win.UltraWinToolbars.PopupMenuTool("Add")
         Dim Appearance78 As Infragistics.Win.Appearance = New Infragistics.Win.Appearance
         Dim ButtonTool102 As Infragistics.Win.UltraWinToolbars.ButtonTool = New Infragistics.Win.UltraWinToolbars.ButtonTool("CloseProject")
         Dim Appearance79 As Infragistics.Win.Appearance = New Infragistics.Win.Appearance
@@ -264,8 +264,8 @@ Partial Public Class Main
         Dim PopupMenuTool34 As Infragistics.Win.UltraWinToolbars.PopupMenuTool = New Infragistics.Win.UltraWinToolbars.PopupMenuTool("ViewToolbars")
         Dim ListTool3 As Infragistics.Win.UltraWinToolbars.ListTool = New Infragistics.Win.UltraWinToolbars.ListTool("ToolbarList")
         Dim PopupMenuTool35 As Infragistics.Win.UltraWinToolbars.PopupMenuTool = New Infragistics.Win.UltraWinToolbars.PopupMenuTool("ProjectContext")
-        Dim PopupMenuTool3X3 As Infragistics.Win.UltraWinToolbars.PopupMenuTool = New Infragistics.Win.UltraWinToolbars.PopupMenuTool("Add")
-        Dim ButtonTool8X As Infragistics.Win.UltraWinToolbars.ButtonTool = New Infragistics.Win.UltraWinToolbars.ButtonTool("Show")
+        Dim ProjectContextMenuAddPopupMenuTool As Infragistics.Win.UltraWinToolbars.PopupMenuTool = New Infragistics.Win.UltraWinToolbars.PopupMenuTool("Add")
+        Dim ProjectContextMenuShowButtonTool As Infragistics.Win.UltraWinToolbars.ButtonTool = New Infragistics.Win.UltraWinToolbars.ButtonTool("Show")
         Dim ButtonTool126 As Infragistics.Win.UltraWinToolbars.ButtonTool = New Infragistics.Win.UltraWinToolbars.ButtonTool("ViewContent")
         Dim ButtonTool127 As Infragistics.Win.UltraWinToolbars.ButtonTool = New Infragistics.Win.UltraWinToolbars.ButtonTool("DuplicateDocument")
         Dim ButtonTool128 As Infragistics.Win.UltraWinToolbars.ButtonTool = New Infragistics.Win.UltraWinToolbars.ButtonTool("DeleteObject")
@@ -298,43 +298,43 @@ Partial Public Class Main
         Dim ButtonTool140 As Infragistics.Win.UltraWinToolbars.ButtonTool = New Infragistics.Win.UltraWinToolbars.ButtonTool("Find")
         Dim Appearance118 As Infragistics.Win.Appearance = New Infragistics.Win.Appearance
         Dim Appearance119 As Infragistics.Win.Appearance = New Infragistics.Win.Appearance
-        Dim PopupMenuTool3XX As Infragistics.Win.UltraWinToolbars.PopupMenuTool = New Infragistics.Win.UltraWinToolbars.PopupMenuTool("LinkTo")
+        Dim LinkToPopupMenuTool As Infragistics.Win.UltraWinToolbars.PopupMenuTool = New Infragistics.Win.UltraWinToolbars.PopupMenuTool("LinkTo")
         Dim ButtonTool141 As Infragistics.Win.UltraWinToolbars.ButtonTool = New Infragistics.Win.UltraWinToolbars.ButtonTool("BuildToolbox")
         Dim Appearance120 As Infragistics.Win.Appearance = New Infragistics.Win.Appearance
         Dim Appearance121 As Infragistics.Win.Appearance = New Infragistics.Win.Appearance
         Dim ButtonTool142 As Infragistics.Win.UltraWinToolbars.ButtonTool = New Infragistics.Win.UltraWinToolbars.ButtonTool("HelpOnSelectedObject")
         Dim Appearance122 As Infragistics.Win.Appearance = New Infragistics.Win.Appearance
         Dim Appearance123 As Infragistics.Win.Appearance = New Infragistics.Win.Appearance
-        Dim ButtonTool7X As Infragistics.Win.UltraWinToolbars.ButtonTool = New Infragistics.Win.UltraWinToolbars.ButtonTool("ConnectToServer")
+        Dim ConnectToServerButtonTool As Infragistics.Win.UltraWinToolbars.ButtonTool = New Infragistics.Win.UltraWinToolbars.ButtonTool("ConnectToServer")
         Dim Appearance124 As Infragistics.Win.Appearance = New Infragistics.Win.Appearance
         Dim LabelTool1 As Infragistics.Win.UltraWinToolbars.LabelTool = New Infragistics.Win.UltraWinToolbars.LabelTool("RecentProjectsLabel")
-        Dim Appearance3X As Infragistics.Win.Appearance = New Infragistics.Win.Appearance
-        Dim PopupMenuTool3X4 As Infragistics.Win.UltraWinToolbars.PopupMenuTool = New Infragistics.Win.UltraWinToolbars.PopupMenuTool("PrintPopup")
+        Dim RecentProjectsLabelSmallAppearance As Infragistics.Win.Appearance = New Infragistics.Win.Appearance
+        Dim PrintPopupMenuTool As Infragistics.Win.UltraWinToolbars.PopupMenuTool = New Infragistics.Win.UltraWinToolbars.PopupMenuTool("PrintPopup")
         Dim Appearance125 As Infragistics.Win.Appearance = New Infragistics.Win.Appearance
-        Dim ButtonTool3X As Infragistics.Win.UltraWinToolbars.ButtonTool = New Infragistics.Win.UltraWinToolbars.ButtonTool("Print")
-        Dim ButtonTool3XX As Infragistics.Win.UltraWinToolbars.ButtonTool = New Infragistics.Win.UltraWinToolbars.ButtonTool("PrintReport")
-        Dim ButtonTool3XXX As Infragistics.Win.UltraWinToolbars.ButtonTool = New Infragistics.Win.UltraWinToolbars.ButtonTool("PrintPreview")
-        Dim ButtonTool3XXXX As Infragistics.Win.UltraWinToolbars.ButtonTool = New Infragistics.Win.UltraWinToolbars.ButtonTool("PageSetup")
-        Dim ButtonTool3XXXXX As Infragistics.Win.UltraWinToolbars.ButtonTool = New Infragistics.Win.UltraWinToolbars.ButtonTool("PrintProject")
-        Dim ButtonTool3XXXXXX As Infragistics.Win.UltraWinToolbars.ButtonTool = New Infragistics.Win.UltraWinToolbars.ButtonTool("WatchList")
-        Dim Appearance3XX As Infragistics.Win.Appearance = New Infragistics.Win.Appearance
-        Dim Appearance3XXX As Infragistics.Win.Appearance = New Infragistics.Win.Appearance
-        Dim PopupMenuTool3XXX5 As Infragistics.Win.UltraWinToolbars.PopupMenuTool = New Infragistics.Win.UltraWinToolbars.PopupMenuTool("Zoom")
-        Dim Appearance3XXXX As Infragistics.Win.Appearance = New Infragistics.Win.Appearance
-        Dim Appearance3XXXXX As Infragistics.Win.Appearance = New Infragistics.Win.Appearance
-        Dim ListTool3XXX As Infragistics.Win.UltraWinToolbars.ListTool = New Infragistics.Win.UltraWinToolbars.ListTool("ZoomList")
-        Dim ButtonTool3XXXXXXX As Infragistics.Win.UltraWinToolbars.ButtonTool = New Infragistics.Win.UltraWinToolbars.ButtonTool("FitSelection")
-        Dim ButtonTool3XXXXXXXX As Infragistics.Win.UltraWinToolbars.ButtonTool = New Infragistics.Win.UltraWinToolbars.ButtonTool("WholePage")
-        Dim ButtonTool3XXXXXXXXX As Infragistics.Win.UltraWinToolbars.ButtonTool = New Infragistics.Win.UltraWinToolbars.ButtonTool("ZoomCustom")
-        Dim ListTool1X As Infragistics.Win.UltraWinToolbars.ListTool = New Infragistics.Win.UltraWinToolbars.ListTool("ZoomList")
+        Dim PrintPopupMenuPrintButtonTool As Infragistics.Win.UltraWinToolbars.ButtonTool = New Infragistics.Win.UltraWinToolbars.ButtonTool("Print")
+        Dim PrintPopupMenuPrintReportButtonTool As Infragistics.Win.UltraWinToolbars.ButtonTool = New Infragistics.Win.UltraWinToolbars.ButtonTool("PrintReport")
+        Dim PrintPopupMenuPrintPreviewButtonTool As Infragistics.Win.UltraWinToolbars.ButtonTool = New Infragistics.Win.UltraWinToolbars.ButtonTool("PrintPreview")
+        Dim PrintPopupMenuPageSetupButtonTool As Infragistics.Win.UltraWinToolbars.ButtonTool = New Infragistics.Win.UltraWinToolbars.ButtonTool("PageSetup")
+        Dim PrintPopupMenuPrintProjectButtonTool As Infragistics.Win.UltraWinToolbars.ButtonTool = New Infragistics.Win.UltraWinToolbars.ButtonTool("PrintProject")
+        Dim WatchListButtonTool As Infragistics.Win.UltraWinToolbars.ButtonTool = New Infragistics.Win.UltraWinToolbars.ButtonTool("WatchList")
+        Dim WatchListLargeAppearance As Infragistics.Win.Appearance = New Infragistics.Win.Appearance
+        Dim WatchListSmallAppearance As Infragistics.Win.Appearance = New Infragistics.Win.Appearance
+        Dim ZoomPopupMenuTool As Infragistics.Win.UltraWinToolbars.PopupMenuTool = New Infragistics.Win.UltraWinToolbars.PopupMenuTool("Zoom")
+        Dim ZoomLargeAppearance As Infragistics.Win.Appearance = New Infragistics.Win.Appearance
+        Dim ZoomSmallAppearance As Infragistics.Win.Appearance = New Infragistics.Win.Appearance
+        Dim ZoomMenuZoomListTool As Infragistics.Win.UltraWinToolbars.ListTool = New Infragistics.Win.UltraWinToolbars.ListTool("ZoomList")
+        Dim ZoomMenuFitSelectionButtonTool As Infragistics.Win.UltraWinToolbars.ButtonTool = New Infragistics.Win.UltraWinToolbars.ButtonTool("FitSelection")
+        Dim ZoomMenuWholePageButtonTool As Infragistics.Win.UltraWinToolbars.ButtonTool = New Infragistics.Win.UltraWinToolbars.ButtonTool("WholePage")
+        Dim ZoomMenuZoomCustomButtonTool As Infragistics.Win.UltraWinToolbars.ButtonTool = New Infragistics.Win.UltraWinToolbars.ButtonTool("ZoomCustom")
+        Dim ZoomListTool As Infragistics.Win.UltraWinToolbars.ListTool = New Infragistics.Win.UltraWinToolbars.ListTool("ZoomList")
         Dim ListToolItem1 As Infragistics.Win.UltraWinToolbars.ListToolItem = New Infragistics.Win.UltraWinToolbars.ListToolItem("Zoom25")
         Dim ListToolItem2 As Infragistics.Win.UltraWinToolbars.ListToolItem = New Infragistics.Win.UltraWinToolbars.ListToolItem("Zoom50")
         Dim ListToolItem3 As Infragistics.Win.UltraWinToolbars.ListToolItem = New Infragistics.Win.UltraWinToolbars.ListToolItem("Zoom75")
         Dim ListToolItem4 As Infragistics.Win.UltraWinToolbars.ListToolItem = New Infragistics.Win.UltraWinToolbars.ListToolItem("Zoom100")
         Dim ListToolItem5 As Infragistics.Win.UltraWinToolbars.ListToolItem = New Infragistics.Win.UltraWinToolbars.ListToolItem("Zoom200")
-        Dim ButtonTool3XXXXXXXXXX As Infragistics.Win.UltraWinToolbars.ButtonTool = New Infragistics.Win.UltraWinToolbars.ButtonTool("ZoomCustom")
-        Dim ButtonTool3XXXXXXXXXXX As Infragistics.Win.UltraWinToolbars.ButtonTool = New Infragistics.Win.UltraWinToolbars.ButtonTool("FitSelection")
-        Dim ButtonTool3XXXXXXXXXXXX As Infragistics.Win.UltraWinToolbars.ButtonTool = New Infragistics.Win.UltraWinToolbars.ButtonTool("WholePage")
+        Dim ZoomCustomButtonTool As Infragistics.Win.UltraWinToolbars.ButtonTool = New Infragistics.Win.UltraWinToolbars.ButtonTool("ZoomCustom")
+        Dim FitSelectionButtonTool As Infragistics.Win.UltraWinToolbars.ButtonTool = New Infragistics.Win.UltraWinToolbars.ButtonTool("FitSelection")
+        Dim WholePageButtonTool As Infragistics.Win.UltraWinToolbars.ButtonTool = New Infragistics.Win.UltraWinToolbars.ButtonTool("WholePage")
         Dim StateButtonTool9 As Infragistics.Win.UltraWinToolbars.StateButtonTool = New Infragistics.Win.UltraWinToolbars.StateButtonTool("RoundDebugValues", "")
         Dim ButtonTool143 As Infragistics.Win.UltraWinToolbars.ButtonTool = New Infragistics.Win.UltraWinToolbars.ButtonTool("Save")
         Dim Appearance126 As Infragistics.Win.Appearance = New Infragistics.Win.Appearance
@@ -355,7 +355,7 @@ Partial Public Class Main
         Dim Appearance132 As Infragistics.Win.Appearance = New Infragistics.Win.Appearance
         Dim ButtonTool150 As Infragistics.Win.UltraWinToolbars.ButtonTool = New Infragistics.Win.UltraWinToolbars.ButtonTool("ClearText")
         Dim Appearance133 As Infragistics.Win.Appearance = New Infragistics.Win.Appearance
-        Dim PopupMenuTool3XXXXXXXXXXXXX As Infragistics.Win.UltraWinToolbars.PopupMenuTool = New Infragistics.Win.UltraWinToolbars.PopupMenuTool("RichText")
+        Dim RichTextPopupMenuTool As Infragistics.Win.UltraWinToolbars.PopupMenuTool = New Infragistics.Win.UltraWinToolbars.PopupMenuTool("RichText")
         Dim ButtonTool151 As Infragistics.Win.UltraWinToolbars.ButtonTool = New Infragistics.Win.UltraWinToolbars.ButtonTool("ClearText")
         Dim ButtonTool152 As Infragistics.Win.UltraWinToolbars.ButtonTool = New Infragistics.Win.UltraWinToolbars.ButtonTool("DuplicateDocument")
         Dim Appearance134 As Infragistics.Win.Appearance = New Infragistics.Win.Appearance
@@ -363,16 +363,16 @@ Partial Public Class Main
         Dim ButtonTool153 As Infragistics.Win.UltraWinToolbars.ButtonTool = New Infragistics.Win.UltraWinToolbars.ButtonTool("EncapsulateCustom")
         Dim Appearance136 As Infragistics.Win.Appearance = New Infragistics.Win.Appearance
         Dim ButtonTool154 As Infragistics.Win.UltraWinToolbars.ButtonTool = New Infragistics.Win.UltraWinToolbars.ButtonTool("AutoLinkSelection")
-        Dim PopupMenuTool3XXXXXXXX As Infragistics.Win.UltraWinToolbars.PopupMenuTool = New Infragistics.Win.UltraWinToolbars.PopupMenuTool("EncapsulatePopup")
+        Dim EncapsulatePopupMenuTool As Infragistics.Win.UltraWinToolbars.PopupMenuTool = New Infragistics.Win.UltraWinToolbars.PopupMenuTool("EncapsulatePopup")
         Dim Appearance137 As Infragistics.Win.Appearance = New Infragistics.Win.Appearance
         Dim ButtonTool155 As Infragistics.Win.UltraWinToolbars.ButtonTool = New Infragistics.Win.UltraWinToolbars.ButtonTool("EncapsulateCustom")
         Dim ButtonTool156 As Infragistics.Win.UltraWinToolbars.ButtonTool = New Infragistics.Win.UltraWinToolbars.ButtonTool("EncapsulateConditional")
         Dim ButtonTool157 As Infragistics.Win.UltraWinToolbars.ButtonTool = New Infragistics.Win.UltraWinToolbars.ButtonTool("EncapsulateConditional")
         Dim Appearance138 As Infragistics.Win.Appearance = New Infragistics.Win.Appearance
-        Dim PopupMenuTool3XX6 As Infragistics.Win.UltraWinToolbars.PopupMenuTool = New Infragistics.Win.UltraWinToolbars.PopupMenuTool("PortFormat")
+        Dim PortFormatPopupMenuTool As Infragistics.Win.UltraWinToolbars.PopupMenuTool = New Infragistics.Win.UltraWinToolbars.PopupMenuTool("PortFormat")
         Dim Appearance139 As Infragistics.Win.Appearance = New Infragistics.Win.Appearance
         Dim ListTool4 As Infragistics.Win.UltraWinToolbars.ListTool = New Infragistics.Win.UltraWinToolbars.ListTool("PortFormatList")
-        Dim ListToolX As Infragistics.Win.UltraWinToolbars.ListTool = New Infragistics.Win.UltraWinToolbars.ListTool("PortFormatList")
+        Dim PortFormatListTool As Infragistics.Win.UltraWinToolbars.ListTool = New Infragistics.Win.UltraWinToolbars.ListTool("PortFormatList")
         Dim ButtonTool158 As Infragistics.Win.UltraWinToolbars.ButtonTool = New Infragistics.Win.UltraWinToolbars.ButtonTool("Replace")
         Dim Appearance140 As Infragistics.Win.Appearance = New Infragistics.Win.Appearance
         Dim Appearance141 As Infragistics.Win.Appearance = New Infragistics.Win.Appearance
@@ -380,11 +380,11 @@ Partial Public Class Main
         Dim Appearance142 As Infragistics.Win.Appearance = New Infragistics.Win.Appearance
         Dim Appearance143 As Infragistics.Win.Appearance = New Infragistics.Win.Appearance
         Dim ButtonTool160 As Infragistics.Win.UltraWinToolbars.ButtonTool = New Infragistics.Win.UltraWinToolbars.ButtonTool("SpaceFiller1")
-        Dim PopupMenuTool3XXXXX7 As Infragistics.Win.UltraWinToolbars.PopupMenuTool = New Infragistics.Win.UltraWinToolbars.PopupMenuTool("PortVisibility")
-        Dim PopupMenuTool3XXXXXX1 As Infragistics.Win.UltraWinToolbars.PopupMenuTool = New Infragistics.Win.UltraWinToolbars.PopupMenuTool("PortVisibilityInput")
-        Dim PopupMenuTool3XXXXXXX2 As Infragistics.Win.UltraWinToolbars.PopupMenuTool = New Infragistics.Win.UltraWinToolbars.PopupMenuTool("PortVisibilityOutput")
-        Dim PopupMenuTool3XXXXXXXX7 As Infragistics.Win.UltraWinToolbars.PopupMenuTool = New Infragistics.Win.UltraWinToolbars.PopupMenuTool("PortVisibilityInput")
-        Dim PopupMenuTool3XXXXXXXXX7 As Infragistics.Win.UltraWinToolbars.PopupMenuTool = New Infragistics.Win.UltraWinToolbars.PopupMenuTool("PortVisibilityOutput")
+        Dim PortVisibilityPopupMenuTool As Infragistics.Win.UltraWinToolbars.PopupMenuTool = New Infragistics.Win.UltraWinToolbars.PopupMenuTool("PortVisibility")
+        Dim PortVisibilityMenuPortVisibilityInputPopupMenuTool As Infragistics.Win.UltraWinToolbars.PopupMenuTool = New Infragistics.Win.UltraWinToolbars.PopupMenuTool("PortVisibilityInput")
+        Dim PortVisibilityMenuPortVisibilityOutputPopupMenuTool As Infragistics.Win.UltraWinToolbars.PopupMenuTool = New Infragistics.Win.UltraWinToolbars.PopupMenuTool("PortVisibilityOutput")
+        Dim PortVisibilityInputPopupMenuTool As Infragistics.Win.UltraWinToolbars.PopupMenuTool = New Infragistics.Win.UltraWinToolbars.PopupMenuTool("PortVisibilityInput")
+        Dim PortVisibilityOutputPopupMenuTool As Infragistics.Win.UltraWinToolbars.PopupMenuTool = New Infragistics.Win.UltraWinToolbars.PopupMenuTool("PortVisibilityOutput")
         Dim PopupMenuTool37 As Infragistics.Win.UltraWinToolbars.PopupMenuTool = New Infragistics.Win.UltraWinToolbars.PopupMenuTool("WorkOffline")
         Dim Appearance144 As Infragistics.Win.Appearance = New Infragistics.Win.Appearance
         Dim Appearance145 As Infragistics.Win.Appearance = New Infragistics.Win.Appearance
@@ -558,7 +558,7 @@ Partial Public Class Main
         CType(PopupMenuTool21, Infragistics.Win.UltraWinToolbars.ToolBase).InstanceProps.IsFirstInGroup = True
         CType(StateButtonTool3, Infragistics.Win.UltraWinToolbars.ToolBase).InstanceProps.IsFirstInGroup = True
         StateButtonTool3.MenuDisplayStyle = Infragistics.Win.UltraWinToolbars.StateButtonMenuDisplayStyle.DisplayToolImage
-        PopupMenuTool19.Tools.AddRange(New Infragistics.Win.UltraWinToolbars.ToolBase() {ButtonTool6X, ButtonTool60, ButtonTool61, ButtonTool62, ButtonTool63, ButtonTool6XX, ButtonTool6XXX, ButtonTool64, ButtonTool65, PopupMenuTool20, PopupMenuTool21, ButtonTool66, ButtonTool67, ButtonTool68, StateButtonTool3})
+        PopupMenuTool19.Tools.AddRange(New Infragistics.Win.UltraWinToolbars.ToolBase() {ViewMenuProjectExplorerButtonTool, ButtonTool60, ButtonTool61, ButtonTool62, ButtonTool63, ViewMenuViewCodeLibraryButtonTool, ViewMenuResourcesViewerButtonTool, ButtonTool64, ButtonTool65, PopupMenuTool20, PopupMenuTool21, ButtonTool66, ButtonTool67, ButtonTool68, StateButtonTool3})
         Appearance48.Image = CType(resources.GetObject("Appearance48.Image"), Object)
         CType(ButtonTool69, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.AppearancesLarge.Appearance = Appearance48
         Appearance49.Image = CType(resources.GetObject("Appearance49.Image"), Object)
@@ -695,11 +695,11 @@ Partial Public Class Main
         CType(ButtonTool101, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.Caption = "Build And Send"
         CType(ButtonTool101, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.Category = "Build"
         CType(ButtonTool101, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.Shortcut = System.Windows.Forms.Shortcut.CtrlShiftB
-        PopupMenuTool3X2.DropDownArrowStyle = Infragistics.Win.UltraWinToolbars.DropDownArrowStyle.Default
+        AddPopupMenuTool.DropDownArrowStyle = Infragistics.Win.UltraWinToolbars.DropDownArrowStyle.Default
         Appearance78.Image = CType(resources.GetObject("Appearance78.Image"), Object)
-        CType(PopupMenuTool3X2, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.AppearancesLarge.Appearance = Appearance78
-        CType(PopupMenuTool3X2, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.Caption = "Add"
-        CType(PopupMenuTool3X2, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.Category = "File"
+        CType(AddPopupMenuTool, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.AppearancesLarge.Appearance = Appearance78
+        CType(AddPopupMenuTool, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.Caption = "Add"
+        CType(AddPopupMenuTool, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.Category = "File"
         Appearance79.Image = CType(resources.GetObject("Appearance79.Image"), Object)
         CType(ButtonTool102, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.AppearancesLarge.Appearance = Appearance79
         CType(ButtonTool102, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.Caption = "C&lose Project"
@@ -826,11 +826,11 @@ Partial Public Class Main
         CType(PopupMenuTool35, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.Caption = "ProjectContext"
         CType(PopupMenuTool35, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.Category = "ProjectContext"
         CType(PopupMenuTool35, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.ShowInCustomizer = False
-        CType(PopupMenuTool3X3, Infragistics.Win.UltraWinToolbars.ToolBase).InstanceProps.IsFirstInGroup = True
-        CType(ButtonTool8X, Infragistics.Win.UltraWinToolbars.ToolBase).InstanceProps.IsFirstInGroup = True
+        CType(ProjectContextMenuAddPopupMenuTool, Infragistics.Win.UltraWinToolbars.ToolBase).InstanceProps.IsFirstInGroup = True
+        CType(ProjectContextMenuShowButtonTool, Infragistics.Win.UltraWinToolbars.ToolBase).InstanceProps.IsFirstInGroup = True
         CType(ButtonTool127, Infragistics.Win.UltraWinToolbars.ToolBase).InstanceProps.IsFirstInGroup = True
         CType(ButtonTool130, Infragistics.Win.UltraWinToolbars.ToolBase).InstanceProps.IsFirstInGroup = True
-        PopupMenuTool35.Tools.AddRange(New Infragistics.Win.UltraWinToolbars.ToolBase() {PopupMenuTool3X3, ButtonTool8X, ButtonTool126, ButtonTool127, ButtonTool128, ButtonTool129, ButtonTool130})
+        PopupMenuTool35.Tools.AddRange(New Infragistics.Win.UltraWinToolbars.ToolBase() {ProjectContextMenuAddPopupMenuTool, ProjectContextMenuShowButtonTool, ButtonTool126, ButtonTool127, ButtonTool128, ButtonTool129, ButtonTool130})
         CType(ButtonTool131, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.Caption = "&Show"
         CType(ButtonTool131, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.Category = "ProjectContext"
         CType(ButtonTool131, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.ShowInCustomizer = False
@@ -900,8 +900,8 @@ Partial Public Class Main
         CType(ButtonTool140, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.Caption = "Find Object"
         CType(ButtonTool140, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.Category = "Edit"
         CType(ButtonTool140, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.Shortcut = System.Windows.Forms.Shortcut.CtrlF
-        CType(PopupMenuTool3XX, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.Caption = "Link To"
-        CType(PopupMenuTool3XX, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.Category = "Drawing"
+        CType(LinkToPopupMenuTool, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.Caption = "Link To"
+        CType(LinkToPopupMenuTool, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.Category = "Drawing"
         Appearance120.Image = CType(resources.GetObject("Appearance120.Image"), Object)
         CType(ButtonTool141, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.AppearancesLarge.Appearance = Appearance120
         Appearance121.Image = CType(resources.GetObject("Appearance121.Image"), Object)
@@ -916,35 +916,35 @@ Partial Public Class Main
         CType(ButtonTool142, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.Category = "Help"
         CType(ButtonTool142, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.Shortcut = System.Windows.Forms.Shortcut.F1
         Appearance124.Image = CType(resources.GetObject("Appearance124.Image"), Object)
-        CType(ButtonTool7X, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.AppearancesLarge.Appearance = Appearance124
-        CType(ButtonTool7X, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.Caption = "Connect To Server"
-        CType(ButtonTool7X, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.Category = "File"
-        Appearance3X.FontData.BoldAsString = "True"
-        CType(LabelTool1, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.AppearancesSmall.Appearance = Appearance3X
+        CType(ConnectToServerButtonTool, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.AppearancesLarge.Appearance = Appearance124
+        CType(ConnectToServerButtonTool, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.Caption = "Connect To Server"
+        CType(ConnectToServerButtonTool, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.Category = "File"
+        RecentProjectsLabelSmallAppearance.FontData.BoldAsString = "True"
+        CType(LabelTool1, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.AppearancesSmall.Appearance = RecentProjectsLabelSmallAppearance
         CType(LabelTool1, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.Caption = "Recent Projects"
-        PopupMenuTool3X4.DropDownArrowStyle = Infragistics.Win.UltraWinToolbars.DropDownArrowStyle.Segmented
+        PrintPopupMenuTool.DropDownArrowStyle = Infragistics.Win.UltraWinToolbars.DropDownArrowStyle.Segmented
         Appearance125.Image = CType(resources.GetObject("Appearance126.Image"), Object)
-        CType(PopupMenuTool3X4, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.AppearancesLarge.Appearance = Appearance125
-        CType(PopupMenuTool3X4, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.Caption = "Print"
-        CType(PopupMenuTool3X4, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.Category = "File"
-        PopupMenuTool3X4.Tools.AddRange(New Infragistics.Win.UltraWinToolbars.ToolBase() {ButtonTool3X, ButtonTool3XX, ButtonTool3XXX, ButtonTool3XXXX, ButtonTool3XXXXX})
-        Appearance3XX.Image = CType(resources.GetObject("Appearance127.Image"), Object)
-        CType(ButtonTool3XXXXXX, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.AppearancesLarge.Appearance = Appearance3XX
-        Appearance3XXX.Image = CType(resources.GetObject("Appearance128.Image"), Object)
-        CType(ButtonTool3XXXXXX, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.AppearancesSmall.Appearance = Appearance3XXX
-        CType(ButtonTool3XXXXXX, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.Caption = "Watch List"
-        CType(ButtonTool3XXXXXX, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.Category = "View"
-        Appearance3XXXX.Image = CType(resources.GetObject("Appearance129.Image"), Object)
-        CType(PopupMenuTool3XXX5, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.AppearancesLarge.Appearance = Appearance3XXXX
-        Appearance3XXXXX.Image = CType(resources.GetObject("Appearance130.Image"), Object)
-        CType(PopupMenuTool3XXX5, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.AppearancesSmall.Appearance = Appearance3XXXXX
-        CType(PopupMenuTool3XXX5, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.Caption = "&Zoom"
-        CType(PopupMenuTool3XXX5, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.Category = "View"
-        CType(PopupMenuTool3XXX5, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.DisplayStyle = Infragistics.Win.UltraWinToolbars.ToolDisplayStyle.ImageOnlyOnToolbars
-        CType(ButtonTool3XXXXXXX, Infragistics.Win.UltraWinToolbars.ToolBase).InstanceProps.IsFirstInGroup = True
-        CType(ButtonTool3XXXXXXXXX, Infragistics.Win.UltraWinToolbars.ToolBase).InstanceProps.IsFirstInGroup = True
-        PopupMenuTool3XXX5.Tools.AddRange(New Infragistics.Win.UltraWinToolbars.ToolBase() {ListTool3XXX, ButtonTool3XXXXXXX, ButtonTool3XXXXXXXX, ButtonTool3XXXXXXXXX})
-        ListTool1X.DisplayCheckmark = False
+        CType(PrintPopupMenuTool, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.AppearancesLarge.Appearance = Appearance125
+        CType(PrintPopupMenuTool, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.Caption = "Print"
+        CType(PrintPopupMenuTool, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.Category = "File"
+        PrintPopupMenuTool.Tools.AddRange(New Infragistics.Win.UltraWinToolbars.ToolBase() {PrintPopupMenuPrintButtonTool, PrintPopupMenuPrintReportButtonTool, PrintPopupMenuPrintPreviewButtonTool, PrintPopupMenuPageSetupButtonTool, PrintPopupMenuPrintProjectButtonTool})
+        WatchListLargeAppearance.Image = CType(resources.GetObject("Appearance127.Image"), Object)
+        CType(WatchListButtonTool, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.AppearancesLarge.Appearance = WatchListLargeAppearance
+        WatchListSmallAppearance.Image = CType(resources.GetObject("Appearance128.Image"), Object)
+        CType(WatchListButtonTool, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.AppearancesSmall.Appearance = WatchListSmallAppearance
+        CType(WatchListButtonTool, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.Caption = "Watch List"
+        CType(WatchListButtonTool, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.Category = "View"
+        ZoomLargeAppearance.Image = CType(resources.GetObject("Appearance129.Image"), Object)
+        CType(ZoomPopupMenuTool, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.AppearancesLarge.Appearance = ZoomLargeAppearance
+        ZoomSmallAppearance.Image = CType(resources.GetObject("Appearance130.Image"), Object)
+        CType(ZoomPopupMenuTool, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.AppearancesSmall.Appearance = ZoomSmallAppearance
+        CType(ZoomPopupMenuTool, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.Caption = "&Zoom"
+        CType(ZoomPopupMenuTool, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.Category = "View"
+        CType(ZoomPopupMenuTool, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.DisplayStyle = Infragistics.Win.UltraWinToolbars.ToolDisplayStyle.ImageOnlyOnToolbars
+        CType(ZoomMenuFitSelectionButtonTool, Infragistics.Win.UltraWinToolbars.ToolBase).InstanceProps.IsFirstInGroup = True
+        CType(ZoomMenuZoomCustomButtonTool, Infragistics.Win.UltraWinToolbars.ToolBase).InstanceProps.IsFirstInGroup = True
+        ZoomPopupMenuTool.Tools.AddRange(New Infragistics.Win.UltraWinToolbars.ToolBase() {ZoomMenuZoomListTool, ZoomMenuFitSelectionButtonTool, ZoomMenuWholePageButtonTool, ZoomMenuZoomCustomButtonTool})
+        ZoomListTool.DisplayCheckmark = False
         ListToolItem1.Key = "Zoom25"
         ListToolItem1.Text = "25%"
         ListToolItem2.Key = "Zoom50"
@@ -955,19 +955,19 @@ Partial Public Class Main
         ListToolItem4.Text = "100%"
         ListToolItem5.Key = "Zoom200"
         ListToolItem5.Text = "200%"
-        ListTool1X.ListToolItemsInternal.Add(CType(ListToolItem1, Object))
-        ListTool1X.ListToolItemsInternal.Add(CType(ListToolItem2, Object))
-        ListTool1X.ListToolItemsInternal.Add(CType(ListToolItem3, Object))
-        ListTool1X.ListToolItemsInternal.Add(CType(ListToolItem4, Object))
-        ListTool1X.ListToolItemsInternal.Add(CType(ListToolItem5, Object))
-        CType(ListTool1X, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.Caption = "ZoomList"
-        CType(ListTool1X, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.Category = "View"
-        CType(ButtonTool3XXXXXXXXXX, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.Caption = "Custom..."
-        CType(ButtonTool3XXXXXXXXXX, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.Category = "View"
-        CType(ButtonTool3XXXXXXXXXXX, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.Caption = "Fit Selection"
-        CType(ButtonTool3XXXXXXXXXXX, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.Category = "View"
-        CType(ButtonTool3XXXXXXXXXXXX, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.Caption = "Whole Page"
-        CType(ButtonTool3XXXXXXXXXXXX, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.Category = "View"
+        ZoomListTool.ListToolItemsInternal.Add(CType(ListToolItem1, Object))
+        ZoomListTool.ListToolItemsInternal.Add(CType(ListToolItem2, Object))
+        ZoomListTool.ListToolItemsInternal.Add(CType(ListToolItem3, Object))
+        ZoomListTool.ListToolItemsInternal.Add(CType(ListToolItem4, Object))
+        ZoomListTool.ListToolItemsInternal.Add(CType(ListToolItem5, Object))
+        CType(ZoomListTool, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.Caption = "ZoomList"
+        CType(ZoomListTool, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.Category = "View"
+        CType(ZoomCustomButtonTool, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.Caption = "Custom..."
+        CType(ZoomCustomButtonTool, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.Category = "View"
+        CType(FitSelectionButtonTool, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.Caption = "Fit Selection"
+        CType(FitSelectionButtonTool, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.Category = "View"
+        CType(WholePageButtonTool, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.Caption = "Whole Page"
+        CType(WholePageButtonTool, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.Category = "View"
         StateButtonTool9.Checked = True
         StateButtonTool9.MenuDisplayStyle = Infragistics.Win.UltraWinToolbars.StateButtonMenuDisplayStyle.DisplayToolImage
         CType(StateButtonTool9, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.Caption = "Round Debug Values"
@@ -1019,8 +1019,8 @@ Partial Public Class Main
         Appearance133.Image = CType(resources.GetObject("Appearance138.Image"), Object)
         CType(ButtonTool150, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.AppearancesSmall.Appearance = Appearance133
         CType(ButtonTool150, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.Caption = "Clear Text"
-        CType(PopupMenuTool3XXXXXXXXXXXXX, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.Caption = "RichText"
-        PopupMenuTool3XXXXXXXXXXXXX.Tools.AddRange(New Infragistics.Win.UltraWinToolbars.ToolBase() {ButtonTool151})
+        CType(RichTextPopupMenuTool, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.Caption = "RichText"
+        RichTextPopupMenuTool.Tools.AddRange(New Infragistics.Win.UltraWinToolbars.ToolBase() {ButtonTool151})
         Appearance134.Image = CType(resources.GetObject("Appearance139.Image"), Object)
         CType(ButtonTool152, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.AppearancesLarge.Appearance = Appearance134
         Appearance135.Image = CType(resources.GetObject("Appearance140.Image"), Object)
@@ -1037,21 +1037,21 @@ Partial Public Class Main
         CType(ButtonTool154, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.Category = "Drawing"
         CType(ButtonTool154, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.Shortcut = System.Windows.Forms.Shortcut.CtrlQ
         Appearance137.Image = CType(resources.GetObject("Appearance142.Image"), Object)
-        CType(PopupMenuTool3XXXXXXXX, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.AppearancesSmall.Appearance = Appearance137
-        CType(PopupMenuTool3XXXXXXXX, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.Caption = "Encapsulate"
-        CType(PopupMenuTool3XXXXXXXX, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.Category = "Drawing"
-        PopupMenuTool3XXXXXXXX.Tools.AddRange(New Infragistics.Win.UltraWinToolbars.ToolBase() {ButtonTool155, ButtonTool156})
+        CType(EncapsulatePopupMenuTool, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.AppearancesSmall.Appearance = Appearance137
+        CType(EncapsulatePopupMenuTool, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.Caption = "Encapsulate"
+        CType(EncapsulatePopupMenuTool, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.Category = "Drawing"
+        EncapsulatePopupMenuTool.Tools.AddRange(New Infragistics.Win.UltraWinToolbars.ToolBase() {ButtonTool155, ButtonTool156})
         Appearance138.Image = CType(resources.GetObject("Appearance143.Image"), Object)
         CType(ButtonTool157, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.AppearancesSmall.Appearance = Appearance138
         CType(ButtonTool157, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.Caption = "In a Conditional Custom Block"
         CType(ButtonTool157, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.Category = "Drawing"
         Appearance139.Image = CType(resources.GetObject("Appearance144.Image"), Object)
-        CType(PopupMenuTool3XX6, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.AppearancesSmall.Appearance = Appearance139
-        CType(PopupMenuTool3XX6, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.Caption = "Format"
-        CType(PopupMenuTool3XX6, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.Category = "Drawing"
-        PopupMenuTool3XX6.Tools.AddRange(New Infragistics.Win.UltraWinToolbars.ToolBase() {ListTool4})
-        CType(ListToolX, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.Caption = "Port Format List"
-        CType(ListToolX, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.Category = "PortFormatContext"
+        CType(PortFormatPopupMenuTool, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.AppearancesSmall.Appearance = Appearance139
+        CType(PortFormatPopupMenuTool, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.Caption = "Format"
+        CType(PortFormatPopupMenuTool, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.Category = "Drawing"
+        PortFormatPopupMenuTool.Tools.AddRange(New Infragistics.Win.UltraWinToolbars.ToolBase() {ListTool4})
+        CType(PortFormatListTool, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.Caption = "Port Format List"
+        CType(PortFormatListTool, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.Category = "PortFormatContext"
         Appearance140.Image = CType(resources.GetObject("Appearance145.Image"), Object)
         CType(ButtonTool158, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.AppearancesLarge.Appearance = Appearance140
         Appearance141.Image = CType(resources.GetObject("Appearance146.Image"), Object)
@@ -1068,11 +1068,11 @@ Partial Public Class Main
         CType(ButtonTool159, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.DescriptionOnMenu = "Print a project"
         CType(ButtonTool160, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.Category = "File"
         CType(ButtonTool160, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.Enabled = False
-        CType(PopupMenuTool3XXXXX7, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.Caption = "Show/Hide Ports"
-        CType(PopupMenuTool3XXXXX7, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.Category = "Drawing"
-        PopupMenuTool3XXXXX7.Tools.AddRange(New Infragistics.Win.UltraWinToolbars.ToolBase() {PopupMenuTool3XXXXXX1, PopupMenuTool3XXXXXXX2})
-        CType(PopupMenuTool3XXXXXXXX7, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.Caption = "Inputs"
-        CType(PopupMenuTool3XXXXXXXXX7, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.Caption = "Outputs"
+        CType(PortVisibilityPopupMenuTool, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.Caption = "Show/Hide Ports"
+        CType(PortVisibilityPopupMenuTool, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.Category = "Drawing"
+        PortVisibilityPopupMenuTool.Tools.AddRange(New Infragistics.Win.UltraWinToolbars.ToolBase() {PortVisibilityMenuPortVisibilityInputPopupMenuTool, PortVisibilityMenuPortVisibilityOutputPopupMenuTool})
+        CType(PortVisibilityInputPopupMenuTool, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.Caption = "Inputs"
+        CType(PortVisibilityOutputPopupMenuTool, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.Caption = "Outputs"
         PopupMenuTool37.DropDownArrowStyle = Infragistics.Win.UltraWinToolbars.DropDownArrowStyle.SegmentedStateButton
         Appearance144.Image = CType(resources.GetObject("Appearance149.Image"), Object)
         CType(PopupMenuTool37, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.AppearancesLarge.Appearance = Appearance144
@@ -1089,7 +1089,7 @@ Partial Public Class Main
         CType(StateButtonTool15, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.Category = "File"
         CType(StateButtonTool16, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.Caption = "Without Tracking"
         CType(StateButtonTool16, Infragistics.Win.UltraWinToolbars.ToolBase).SharedPropsInternal.Category = "File"
-        Me.utmMain.Tools.AddRange(New Infragistics.Win.UltraWinToolbars.ToolBase() {PopupMenuTool1, ButtonTool8, ButtonTool9, PopupMenuTool8, ButtonTool11, ButtonTool12, ListTool1, ButtonTool13, PopupMenuTool9, MdiWindowListTool2, ButtonTool14, ButtonTool15, ButtonTool17, ButtonTool18, ButtonTool19, ButtonTool20, PopupMenuTool10, PopupMenuTool14, PopupMenuTool15, ButtonTool38, ButtonTool41, ButtonTool42, PopupMenuTool16, ButtonTool44, PopupMenuTool17, ButtonTool54, PopupMenuTool18, ButtonTool58, ButtonTool59, PopupMenuTool19, ButtonTool69, ButtonTool70, ButtonTool71, ButtonTool72, ButtonTool73, ButtonTool74, ButtonTool75, ButtonTool76, ButtonTool77, ButtonTool78, ButtonTool79, ButtonTool80, PopupMenuTool22, ButtonTool84, ButtonTool85, ButtonTool86, ButtonTool87, PopupMenuTool23, PopupMenuTool24, ButtonTool99, ButtonTool100, ButtonTool101, PopupMenuTool3X2, ButtonTool102, ButtonTool103, StateButtonTool5, PopupMenuTool29, ButtonTool106, ButtonTool107, StateButtonTool6, ButtonTool108, ButtonTool109, ButtonTool110, ButtonTool111, PopupMenuTool30, ButtonTool114, ButtonTool115, ButtonTool116, PopupMenuTool31, ButtonTool120, ButtonTool121, PopupMenuTool32, ButtonTool123, ButtonTool124, ButtonTool125, PopupMenuTool34, ListTool3, PopupMenuTool35, ButtonTool131, ButtonTool132, ButtonTool133, ButtonTool134, ButtonTool135, ButtonTool136, ButtonTool137, ButtonTool138, StateButtonTool7, ButtonTool139, StateButtonTool8, ButtonTool140, PopupMenuTool3XX, ButtonTool141, ButtonTool142, ButtonTool7X, LabelTool1, PopupMenuTool3X4, ButtonTool3XXXXXX, PopupMenuTool3XXX5, ListTool1X, ButtonTool3XXXXXXXXXX, ButtonTool3XXXXXXXXXXX, ButtonTool3XXXXXXXXXXXX, StateButtonTool9, ButtonTool143, ButtonTool144, ButtonTool145, StateButtonTool10, StateButtonTool11, PopupMenuTool36, ButtonTool148, ButtonTool149, ButtonTool150, PopupMenuTool3XXXXXXXXXXXXX, ButtonTool152, ButtonTool153, ButtonTool154, PopupMenuTool3XXXXXXXX, ButtonTool157, PopupMenuTool3XX6, ListToolX, ButtonTool158, ButtonTool159, ButtonTool160, PopupMenuTool3XXXXX7, PopupMenuTool3XXXXXXXX7, PopupMenuTool3XXXXXXXXX7, PopupMenuTool37, StateButtonTool14, StateButtonTool15, StateButtonTool16})
+        Me.utmMain.Tools.AddRange(New Infragistics.Win.UltraWinToolbars.ToolBase() {PopupMenuTool1, ButtonTool8, ButtonTool9, PopupMenuTool8, ButtonTool11, ButtonTool12, ListTool1, ButtonTool13, PopupMenuTool9, MdiWindowListTool2, ButtonTool14, ButtonTool15, ButtonTool17, ButtonTool18, ButtonTool19, ButtonTool20, PopupMenuTool10, PopupMenuTool14, PopupMenuTool15, ButtonTool38, ButtonTool41, ButtonTool42, PopupMenuTool16, ButtonTool44, PopupMenuTool17, ButtonTool54, PopupMenuTool18, ButtonTool58, ButtonTool59, PopupMenuTool19, ButtonTool69, ButtonTool70, ButtonTool71, ButtonTool72, ButtonTool73, ButtonTool74, ButtonTool75, ButtonTool76, ButtonTool77, ButtonTool78, ButtonTool79, ButtonTool80, PopupMenuTool22, ButtonTool84, ButtonTool85, ButtonTool86, ButtonTool87, PopupMenuTool23, PopupMenuTool24, ButtonTool99, ButtonTool100, ButtonTool101, AddPopupMenuTool, ButtonTool102, ButtonTool103, StateButtonTool5, PopupMenuTool29, ButtonTool106, ButtonTool107, StateButtonTool6, ButtonTool108, ButtonTool109, ButtonTool110, ButtonTool111, PopupMenuTool30, ButtonTool114, ButtonTool115, ButtonTool116, PopupMenuTool31, ButtonTool120, ButtonTool121, PopupMenuTool32, ButtonTool123, ButtonTool124, ButtonTool125, PopupMenuTool34, ListTool3, PopupMenuTool35, ButtonTool131, ButtonTool132, ButtonTool133, ButtonTool134, ButtonTool135, ButtonTool136, ButtonTool137, ButtonTool138, StateButtonTool7, ButtonTool139, StateButtonTool8, ButtonTool140, LinkToPopupMenuTool, ButtonTool141, ButtonTool142, ConnectToServerButtonTool, LabelTool1, PrintPopupMenuTool, WatchListButtonTool, ZoomPopupMenuTool, ZoomListTool, ZoomCustomButtonTool, FitSelectionButtonTool, WholePageButtonTool, StateButtonTool9, ButtonTool143, ButtonTool144, ButtonTool145, StateButtonTool10, StateButtonTool11, PopupMenuTool36, ButtonTool148, ButtonTool149, ButtonTool150, RichTextPopupMenuTool, ButtonTool152, ButtonTool153, ButtonTool154, EncapsulatePopupMenuTool, ButtonTool157, PortFormatPopupMenuTool, PortFormatListTool, ButtonTool158, ButtonTool159, ButtonTool160, PortVisibilityPopupMenuTool, PortVisibilityInputPopupMenuTool, PortVisibilityOutputPopupMenuTool, PopupMenuTool37, StateButtonTool14, StateButtonTool15, StateButtonTool16})
     End Sub
 
 #End Region
