@@ -330,10 +330,10 @@ namespace Braretix.Emulator.Device.Configuration
 				// Notifications for one file less than a second apart are collapsed into one,
 				// because a single save often raises several Changed events; a change inside that
 				// second is reported once the second has passed.
-				if (!m_FilesLastUpdateNotification.ContainsKey(e.FilePath.ToLower()) ||
-					DateTime.Now.Subtract(m_FilesLastUpdateNotification[e.FilePath.ToLower()]).TotalSeconds > 1)
+				if (!m_FilesLastUpdateNotification.ContainsKey(key) ||
+					DateTime.Now.Subtract(m_FilesLastUpdateNotification[key]).TotalSeconds > 1)
 				{
-					m_FilesLastUpdateNotification[e.FilePath.ToLower()] = DateTime.Now;
+					m_FilesLastUpdateNotification[key] = DateTime.Now;
 					raiseEvent = true;
 				}
 				else if (m_FilesPendingUpdateNotification.Add(key))
