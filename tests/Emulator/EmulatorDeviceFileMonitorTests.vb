@@ -16,15 +16,6 @@ Public Class EmulatorDeviceFileMonitorTests
         Return monitor
     End Function
 
-    ''' <summary>Waits up to five seconds for the condition.</summary>
-    Private Shared Function Within(condition As Func(Of Boolean)) As Boolean
-        Dim until = DateTime.Now.AddSeconds(5)
-        Do Until condition() OrElse DateTime.Now > until
-            Threading.Thread.Sleep(100)
-        Loop
-        Return condition()
-    End Function
-
     <Fact>
     Public Sub AFileReplacedByATemporaryFileRightAfterAWriteIsReportedWithTheNewContent()
         Dim seen As New Collections.Concurrent.ConcurrentQueue(Of String)
@@ -32,10 +23,10 @@ Public Class EmulatorDeviceFileMonitorTests
             Using Watch(folder.Path, seen)
                 Dim file = Path.Combine(folder.Path, "av1.xml"), temporary = Path.Combine(folder.Path, "av1.tmp")
                 IO.File.WriteAllText(file, "1")
-                Assert.True(Within(Function() seen.Count > 0))
+                Assert.True(EmulatorGfxSession.WaitFor(Function() seen.Count > 0, 5))
                 IO.File.WriteAllText(temporary, "2")
                 IO.File.Replace(temporary, file, Nothing)
-                Assert.True(Within(Function() seen.Last() = "av1.xml:2"))
+                Assert.True(EmulatorGfxSession.WaitFor(Function() seen.Last() = "av1.xml:2", 5))
             End Using
         End Using
     End Sub
@@ -47,9 +38,9 @@ Public Class EmulatorDeviceFileMonitorTests
             Using Watch(folder.Path, seen)
                 Dim file = Path.Combine(folder.Path, "av1.xml")
                 IO.File.WriteAllText(file, "1")
-                Assert.True(Within(Function() seen.Count > 0))
+                Assert.True(EmulatorGfxSession.WaitFor(Function() seen.Count > 0, 5))
                 IO.File.WriteAllText(file, "2")
-                Assert.True(Within(Function() seen.Last() = "av1.xml:2"))
+                Assert.True(EmulatorGfxSession.WaitFor(Function() seen.Last() = "av1.xml:2", 5))
             End Using
         End Using
     End Sub
