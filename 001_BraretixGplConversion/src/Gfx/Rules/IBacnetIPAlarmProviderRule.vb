@@ -46,9 +46,9 @@ Namespace Gfx.Rules
                 Dim IpAnalogAlarm As BacnetIPAnalogAlarm = DirectCast(AI.AlarmProperty.Value, BacnetIPAnalogAlarm)
 
                 executed = Tools.Units.ChangeValue(context, IpAnalogAlarm.HighLimit, targetFormatObject, {"BaseValue"}, Me, False)
-                ' AndAlso means LowLimit is converted only when the HighLimit conversion returned
-                ' True.
-                executed = executed AndAlso Tools.Units.ChangeValue(context, IpAnalogAlarm.LowLimit, targetFormatObject, {"BaseValue"}, Me, False)
+                ' LowLimit is converted whatever the HighLimit conversion returned; a change to
+                ' either limit reports True.
+                executed = Tools.Units.ChangeValue(context, IpAnalogAlarm.LowLimit, targetFormatObject, {"BaseValue"}, Me, False) OrElse executed
 
             End If 'If
 
