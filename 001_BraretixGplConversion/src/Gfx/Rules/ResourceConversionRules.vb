@@ -286,7 +286,7 @@ Namespace Gfx.Rules
             ' The names are separated by '|'. For example, "StandardRegisters|SharedRegisters"
             ' adds two entries.
             Dim names() As String = XmlTools.GetAttributeValue("registerNames", xmlNode, String.Empty).Split("|"c)
-            If (names Is Nothing OrElse names.Length = 0) Then
+            If (names Is Nothing OrElse names.Length = 0 OrElse (names.Length = 1 AndAlso names(0).Length = 0)) Then
                 names = New String() {"StandardRegisters", "SharedRegisters", "DefaultRegisters", "ConstantRegisters"}
             End If
             For Each s As String In names
