@@ -82,7 +82,7 @@ Namespace Lexicon.Encoding
         Public Shared Function GetLexiconKey(ByVal value As String) As String
             ' Spaces are trimmed at both ends and inner spaces become '_'. For example, " Main
             ' Menu " becomes "$[Main_Menu]$".
-            Return String.Format(String.Format("{0}{1}{2}", KeyPrefix, value.Trim(" "c).Replace(" "c, ReplacingSpaceChar), KeySuffix))
+            Return String.Format("{0}{1}{2}", KeyPrefix, value.Trim(" "c).Replace(" "c, ReplacingSpaceChar), KeySuffix)
         End Function
 
         ''' <summary>
