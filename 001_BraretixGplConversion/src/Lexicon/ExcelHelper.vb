@@ -47,7 +47,7 @@ Namespace Lexicon
 
                 book.Save(filename.OutputFileName)
             Catch ex As Exception
-                Throw New Exception(String.Format(String.Format("Saving lexicon Excel file '{0}' error: {1}.", filename.OutputFileName, ex.Message)), ex.InnerException)
+                Throw New Exception(String.Format("Saving lexicon Excel file '{0}' error: {1}.", filename.OutputFileName, ex.Message), ex)
             End Try
         End Sub
 
@@ -83,7 +83,7 @@ Namespace Lexicon
                             lexicon(CStr(row.Cells(0).Value)) = row.Cells(startColumn).Value.ToString
                         End If
                     Catch ex As Exception
-                        Throw New Exception(String.Format(String.Format("The row {0} error : {1}.", line, ex.Message)), ex.InnerException)
+                        Throw New Exception(String.Format("The row {0} error : {1}.", line, ex.Message), ex)
                     End Try
                 Next
 
@@ -95,7 +95,7 @@ Namespace Lexicon
                 End If
 
             Catch ex As Exception
-                Throw New Exception(String.Format(String.Format("Loading lexicon Excel file '{0}' error: {1}.", file.Name, ex.Message)), ex.InnerException)
+                Throw New Exception(String.Format("Loading lexicon Excel file '{0}' error: {1}.", file.Name, ex.Message), ex)
             End Try
         End Sub
 
@@ -128,12 +128,12 @@ Namespace Lexicon
                         lexicon.Add(row.Cells(valueColumn).Value.ToString)
 
                     Catch ex As Exception
-                        Throw New Exception(String.Format(String.Format("The row {0} error : {1}.", line, ex.Message)), ex.InnerException)
+                        Throw New Exception(String.Format("The row {0} error : {1}.", line, ex.Message), ex)
                     End Try
                 Next
 
             Catch ex As Exception
-                Throw New Exception(String.Format(String.Format("Loading lexicon Excel file '{0}' error: {1}.", filename, ex.Message)), ex.InnerException)
+                Throw New Exception(String.Format("Loading lexicon Excel file '{0}' error: {1}.", filename, ex.Message), ex)
             End Try
 
         End Sub
