@@ -200,7 +200,7 @@ Namespace Lexicon
             ' Mirrors the input's folder layout. Input base C:\in, input C:\in\sub\a.x and output
             ' base D:\out give D:\out\sub\a.x. The input path must start with the input base.
             If folderbase IsNot Nothing AndAlso Not [String].IsNullOrEmpty(folderbase.InputBaseDirectory) Then
-                OutputFileName = String.Format("{0}\{1}", folderbase.OutputBaseDirectory.Trim(CChar("\")), folderbase.Name.Substring(folderbase.InputBaseDirectory.Length).Trim(CChar("\")))
+                OutputFileName = String.Format("{0}\{1}", folderbase.OutputBaseDirectory.TrimEnd(CChar("\")), folderbase.Name.Substring(folderbase.InputBaseDirectory.Length).Trim(CChar("\")))
             Else
                 ' Inputs that are not folder-based keep their output path, or an empty one.
                 OutputFileName = If([String].IsNullOrEmpty(file.OutputFileName), "", file.OutputFileName)
