@@ -40,8 +40,8 @@ Namespace Lexicon
             Get
                 ' Error takes precedence over Warning for the label. For example, found 10 and
                 ' changed 8 under Warning gives "<message> ---> Warning : 2 lexicons are missing."
-                If (Status() And (LexiconConversionStatus.Error Or LexiconConversionStatus.Warning)) > 0 Then
-                    Dim errorMotif = If((Status() And LexiconConversionStatus.Error) > 0, "Error", "Warning")
+                If (MyClass.Status() And (LexiconConversionStatus.Error Or LexiconConversionStatus.Warning)) > 0 Then
+                    Dim errorMotif = If((MyClass.Status() And LexiconConversionStatus.Error) > 0, "Error", "Warning")
                     Return String.Format(String.Format("{0} {1}{2} : {3} lexicons are missing.", String.Format(MyBase.Message, ItemsFound, ItemsChanged), DetailTextHeader, errorMotif, (ItemsFound - ItemsChanged)))
                 Else
                     Return String.Format(MyBase.Message, ItemsFound, ItemsChanged)
