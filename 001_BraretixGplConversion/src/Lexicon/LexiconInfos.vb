@@ -109,10 +109,11 @@ Namespace Lexicon
         Public Sub New(name As String, value As String)
             Me._Name = name
             Me.Value = value
-            ' The extension is the text after the last dot of the whole name, in lower case, for
-            ' example "dg5" from "C:\Jobs\Plant.DG5". A dot at position 0, or no dot at all, gives
-            ' an empty extension.
-            Me._Extension = If(Me.Name.LastIndexOf(".") > 0, Me.Name.Substring(Me.Name.LastIndexOf(".") + 1).ToLower(), String.Empty)
+            ' The extension is the text after the last dot of the file name part, in lower case, for
+            ' example "dg5" from "C:\Jobs\Plant.DG5". A dot at the start of the file name, or no dot
+            ' in the file name at all, gives an empty extension.
+            Dim nameStart As Integer = Me.Name.LastIndexOfAny(New Char() {"\"c, "/"c}) + 1
+            Me._Extension = If(Me.Name.LastIndexOf(".") > nameStart, Me.Name.Substring(Me.Name.LastIndexOf(".") + 1).ToLower(), String.Empty)
         End Sub
 
         Public Sub New(name As String)
