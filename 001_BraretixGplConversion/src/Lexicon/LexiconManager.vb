@@ -631,15 +631,14 @@ Namespace Lexicon
                     If lexicon.ContainsKey(keys.Item(text)) Then
                         If Not String.IsNullOrEmpty(lexicon.Item(keys.Item(text))) Then
                             path.Value(i) = Encoding.DG5.ToText(lexicon.Item(keys.Item(text)))
+                            info.BindingResourceNamesChanged += 1
+                            changed = True
                         Else
                             info.UpdateInfo(
                                                    "{2}The binding '{0}'{1} resource name found in lexicons but the lexicon value is null.",
                                                    {String.Join("/", texts), CustomLexiconFormat, "---> "}, 1,
                                                    LexiconConversionStatus.Warning)
                         End If
-
-                        info.BindingResourceNamesChanged += 1
-                        changed = True
                     End If
 
                     info.BindingResourceNamesFound += 1
@@ -1049,6 +1048,15 @@ Namespace Lexicon
                 Dim enums As New Dictionary(Of String, Enumeration)
                 For Each en In snippet.Enumerations
                     FillTranslatedEnumFormat(en, lexicon, taskInfo, enums)
+                Next
+                For Each en In snippet.Enumerations
+                    If enums.ContainsKey(en.Key) Then
+                        Dim translated = enums(en.Key)
+                        en.Name = translated.Name
+                        For index As Integer = 0 To en.Members.Count - 1
+                            en.Members.Item(index).TextValue = translated.Members.Item(index).TextValue
+                        Next
+                    End If
                 Next
                 Result.Add(taskInfo)
                 snippet.TaskSummaryInfos.Add(taskInfo)
