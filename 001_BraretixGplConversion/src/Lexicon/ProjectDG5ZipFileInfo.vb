@@ -104,7 +104,7 @@ Namespace Lexicon
         Private Sub OpenCompressedDG5File(result As ProjectDG5ZipFileInfo)
             Dim lZipEntries As List(Of IZipEntry) = Nothing
             Try
-                Using stream = New System.IO.FileStream(Me.Name, IO.FileMode.Open)
+                Using stream = New System.IO.FileStream(Me.Name, IO.FileMode.Open, IO.FileAccess.Read)
                     lZipEntries = ZipCompressionTools.DecompressStreams(stream)
                     For Each zipEntry In lZipEntries
                         ' The extension match is case-insensitive. DG5 and JSON entries are
@@ -124,7 +124,7 @@ Namespace Lexicon
             Catch ex As Exception
                 ' Any failure, including a missing file under FileMode.Open, is rethrown with the
                 ' zip file name in the message.
-                Throw New Exception(String.Format("The zip file '{0}' error: {1}", Me.Name, ex.Message), ex.InnerException)
+                Throw New Exception(String.Format("The zip file '{0}' error: {1}", Me.Name, ex.Message), ex)
             Finally
                 ' This is still Nothing when the file could not be opened or decompressed.
                 If lZipEntries IsNot Nothing Then
