@@ -428,7 +428,7 @@ Public NotInheritable Class Units
             ' is prepended to the standard name of the new unit before the lookup.
             format.Value = New Braretix.Gpl.Model.Configuration.Common.SmartVueValueHolder(ConvertEnum(Of Braretix.Gpl.Model.Configuration.Common.SmartVueUnitIcon)(ConvertFormat(cieUnits, context.MeasurementSystem).Id, currentUnit.ToString.StartsWith("Blink"), "Blink"))
             If Loggers.Logger.IsInfoEnabled Then
-                Dim newUnit As Braretix.Gpl.Model.Configuration.Common.SmartVueUnit = format.Value.ValueSelect
+                Dim newUnit As Braretix.Gpl.Model.Configuration.Common.SmartVueUnitIcon = format.Value.ValueSelect
                 owner.AddConversionInfo(String.Format("The format {0} on SmartVueUnitIcon is converted from {1} to {2} on the object {3}", format.DisplayName, currUnit.ToString, newUnit.ToString, item.GetType.Name))
             End If
             Return True
@@ -562,7 +562,7 @@ Public NotInheritable Class Units
                 Return False
             End Try
             Try
-                Console.WriteLine(String.Format("The value {0} converted to the value {1} on the property {2} of the object {3} (from {4} to {5}).", currValue, newValue.ToString, path, item.GetType.Name, CType(format, Braretix.Network.Data.Units.Unit).Id.ToString, CType(toFormat, Braretix.Network.Data.Units.Unit).Id.ToString))
+                Console.WriteLine(String.Format("The value {0} converted to the value {1} on the property {2} of the object {3} (from {4} to {5}).", currValue, newValue.ToString, path, item.GetType.Name, GetFormatName(format), GetFormatName(toFormat)))
                 valueProperty.SetValue(objProperty, newValue, Nothing)
                 If Loggers.Logger.IsInfoEnabled Then
                     owner.AddConversionInfo(String.Format("The value {0} converted to the value {1} on the property {2} of the object {3}.", currValue, newValue.ToString, path, item.GetType.Name))
