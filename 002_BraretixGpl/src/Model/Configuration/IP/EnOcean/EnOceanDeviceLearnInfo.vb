@@ -34,7 +34,7 @@ Namespace Model.Configuration.IP.EnOcean
         <Category("EnOcean")>
         Public ReadOnly Property DeviceProfileName As CustomGenericProperty(Of String)
             Get
-                Return Properties("DeviceProfileName").Value
+                Return Properties("DeviceProfileName")
             End Get
         End Property
 
