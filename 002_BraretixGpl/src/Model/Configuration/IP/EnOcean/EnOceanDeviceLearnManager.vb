@@ -100,6 +100,7 @@ Namespace Model.Configuration.IP.EnOcean
         Private ReadOnly DefaultDeviceId As String = "00000000"
         Private m_SynchronizationObject As System.ComponentModel.ISynchronizeInvoke
         Private m_LearnProcessCancellationTokenSource As Threading.CancellationTokenSource
+        Private ReadOnly m_LearnLock As New Object
         Private m_DeviceId As String = DefaultDeviceId
         Private m_EquipmentProfile As Integer = 0
         ''' <summary>
@@ -114,6 +115,7 @@ Namespace Model.Configuration.IP.EnOcean
             Logger.Debug("StartLearnMode (start)")
             Try
                 ' Only one learn run at a time. A call while a run is active does nothing.
+                SyncLock m_LearnLock
                 If m_LearnProcessCancellationTokenSource Is Nothing Then
                     m_LearnProcessCancellationTokenSource = New Threading.CancellationTokenSource
                     ' The surrounding Try only covers scheduling. Worker exceptions are not caught
@@ -123,22 +125,28 @@ Namespace Model.Configuration.IP.EnOcean
                                                 m_LearnProcessCancellationTokenSource.Token) _
                         .ContinueWith(Sub()
                                           Logger.Debug("StartLearnMode (done)")
-                                          ' The cancel state is read before Dispose, because Token
-                                          ' on a disposed source throws ObjectDisposedException.
-                                          Dim token = m_LearnProcessCancellationTokenSource.Token
-                                          Dim wasCanceled = token.IsCancellationRequested
+                                          Dim keepLearning As Boolean
+                                          SyncLock m_LearnLock
+                                              ' The cancel state is read before Dispose, because Token
+                                              ' on a disposed source throws ObjectDisposedException.
+                                              Dim token = m_LearnProcessCancellationTokenSource.Token
+                                              Dim wasCanceled = token.IsCancellationRequested
 
-                                          m_LearnProcessCancellationTokenSource.Dispose()
-                                          ' Clearing the field lets the restart below create a
-                                          ' fresh source. StopLearnMode does nothing until then.
-                                          m_LearnProcessCancellationTokenSource = Nothing
+                                              m_LearnProcessCancellationTokenSource.Dispose()
+                                              ' Clearing the field lets the restart below create a
+                                              ' fresh source. The lock keeps StopLearnMode waiting until then.
+                                              m_LearnProcessCancellationTokenSource = Nothing
 
-                                          ' Learning repeats until a non-default id is read, an
-                                          ' error message is set, or StopLearnMode cancels.
-                                          If Not wasCanceled AndAlso String.Equals(DefaultDeviceId, m_DeviceId) AndAlso String.IsNullOrEmpty(m_ErrorMessage) Then
-                                              'keep learning
-                                              StartLearnMode()
-                                          Else
+                                              ' Learning repeats until a non-default id is read, an
+                                              ' error message is set, or StopLearnMode cancels.
+                                              keepLearning = Not wasCanceled AndAlso String.Equals(DefaultDeviceId, m_DeviceId) AndAlso String.IsNullOrEmpty(m_ErrorMessage)
+                                              If keepLearning Then
+                                                  'keep learning
+                                                  StartLearnMode()
+                                              End If
+                                          End SyncLock
+
+                                          If Not keepLearning Then
                                               Dim action As Action = Sub()
                                                                          Logger.Trace("Raising LearnedDataReceived")
                                                                          RaiseEvent LearnedDataReceived(Me, EventArgs.Empty)
@@ -156,6 +164,7 @@ Namespace Model.Configuration.IP.EnOcean
 
                                       End Sub)
                 End If
+                End SyncLock
             Catch ex As Exception
                 ErrorManager.LogError(ex,
                                   "Unable to send the start Learn command to the device. The error was: ")
@@ -196,19 +205,23 @@ Namespace Model.Configuration.IP.EnOcean
                     m_ErrorMessage = errorMsg
                 Else
                     ' A 409 carries a job error body whose Details become the message. Any other
-                    ' status code leaves m_ErrorMessage empty, so learning restarts.
+                    ' status code stores the exception message, which ends the learn loop.
                     If bre.Response.StatusCode = System.Net.HttpStatusCode.Conflict Then
                         Dim errorResponse = New BacnetIPJobErrorResponse
                         ObjectXmlHelper.ReadFromXml(errorResponse, bre.Response.Content)
                         Logger.Debug(errorResponse.Details.Value, bre)
                         m_ErrorMessage = errorResponse.Details.Value
+                    Else
+                        Logger.Debug(bre.Message, bre)
+                        m_ErrorMessage = bre.Message
                     End If
                 End If
             Catch ex As Exception
-                ' The message is only logged, and m_ErrorMessage is left unchanged. A
+                ' The message is logged and stored in m_ErrorMessage, which ends the learn loop. A
                 ' NullReferenceException's text is omitted from the log line.
                 Dim errorMsg = $"Unknown error learning device{If(TypeOf ex Is NullReferenceException, String.Empty, ": " & ex.Message)}"
                 Logger.Debug(errorMsg, ex)
+                m_ErrorMessage = errorMsg
             End Try
         End Sub
 
@@ -281,9 +294,11 @@ Namespace Model.Configuration.IP.EnOcean
         ''' device, and the continuation raises the event.
         ''' </summary>
         Public Sub StopLearnMode() Implements IEnOceanDeviceLearnManager.StopLearnMode
-            If m_LearnProcessCancellationTokenSource IsNot Nothing Then
-                m_LearnProcessCancellationTokenSource.Cancel()
-            End If
+            SyncLock m_LearnLock
+                If m_LearnProcessCancellationTokenSource IsNot Nothing Then
+                    m_LearnProcessCancellationTokenSource.Cancel()
+                End If
+            End SyncLock
         End Sub
 #End Region
 
