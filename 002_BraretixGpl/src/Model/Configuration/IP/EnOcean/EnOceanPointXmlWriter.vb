@@ -70,9 +70,11 @@ Namespace Model.Configuration.IP.EnOcean
                     ' If input has additional properties, add via device profile
                     Dim input As EnOceanDeviceInputInfo = deviceType.DeviceInputs.Where(Function(i) ObjectToWrite.Name.Value.StartsWith(i.Name)).FirstOrDefault()
 
-                    WriteInputAdditionalAttributes(input, node)
+                    If input IsNot Nothing Then
+                        WriteInputAdditionalAttributes(input, node)
 
-                    WriteInputConversionLookupTable(input, node)
+                        WriteInputConversionLookupTable(input, node)
+                    End If
                 End If
 
                 ' Scaling factors depend only on the point's units, so they are written even when
