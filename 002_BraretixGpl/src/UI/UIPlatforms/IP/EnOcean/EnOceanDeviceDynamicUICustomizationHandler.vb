@@ -180,8 +180,9 @@ Namespace UI.UIPlatforms.IP.EnOcean
         Private m_Images As Dictionary(Of String, Drawing.Image)
 
         ''' <summary>
-        ''' These fields are overwritten on each call, so they hold only the controls of the most
-        ''' recently customized DeviceId editor.
+        ''' These fields are overwritten on each call, so they hold the controls of the most
+        ''' recently customized DeviceId editor. A learn button click points the editor and signal
+        ''' fields back to its own editor and controls.
         ''' </summary>
         Public Overrides Sub CustomizePropertyEditor(ByVal prop As Braretix.Shared.Properties.ObjectProperty, ByVal editor As PropertyEditor)
 
@@ -203,17 +204,26 @@ Namespace UI.UIPlatforms.IP.EnOcean
             m_LearnButton.Size = editor.ScalingHelper.ScaleSize(New Drawing.Size(70, m_LearnButton.Size.Height))
             m_LearnButton.UseVisualStyleBackColor = True
             m_DeviceIDEditor = editor
-            ' The lambda captures this resource, so each button learns for the resource of its own
-            ' editor.
-            AddHandler m_LearnButton.Click, Sub(clickSender, clickEvent) Learn(resource)
 
             ' The images and both controls must exist before RefreshSignalBars, which uses all of
             ' them.
-            InitilizeImages(resource)
+            If m_Images Is Nothing Then
+                InitilizeImages(resource)
+            End If
             m_SignalBarsPictureBox = New PictureBox With {.Size = New Drawing.Size(18, 18), .SizeMode = PictureBoxSizeMode.StretchImage, .Visible = True}
             m_SignalStrengthLabel = New Label With {.Text = "", .TextAlign = Drawing.ContentAlignment.MiddleLeft, .AutoSize = True, .Visible = True}
             ' -255 shows the disabled image with an empty label, meaning no reading yet.
             RefreshSignalBars(-255)
+            ' The lambda captures this resource, its editor and its signal controls, so each button
+            ' learns for the resource of its own editor and shows the signal on that editor.
+            Dim signalBars = m_SignalBarsPictureBox
+            Dim signalLabel = m_SignalStrengthLabel
+            AddHandler m_LearnButton.Click, Sub(clickSender, clickEvent)
+                                                m_DeviceIDEditor = editor
+                                                m_SignalBarsPictureBox = signalBars
+                                                m_SignalStrengthLabel = signalLabel
+                                                Learn(resource)
+                                            End Sub
 
             editor.ExtraControls.Add(m_LearnButton)
             editor.ExtraControls.Add(m_SignalBarsPictureBox)
@@ -292,8 +302,8 @@ Namespace UI.UIPlatforms.IP.EnOcean
 
                     Catch ex As NoMoreResourceAvailableException
                         ' Assigning DeviceType can run out of resources. DeviceId has already been
-                        ' updated at that point, and the message goes to the last customized
-                        ' DeviceId editor.
+                        ' updated at that point, and the message goes to the DeviceId editor of the
+                        ' learned device.
                         m_DeviceIDEditor.CustomError = ex.Message
                     End Try
 
