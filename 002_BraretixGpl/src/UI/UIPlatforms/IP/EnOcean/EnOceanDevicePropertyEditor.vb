@@ -528,8 +528,11 @@ Namespace UI.UIPlatforms.IP.EnOcean
             ' The lookup key is the sensor's EquipmentProfileValue, set as the node key in
             ' AddSensorsToTree. A node exists only for a sensor that passed the group and platform
             ' filters.
-            m_SensorTreeView.GetNodeByKey(sensorToDisplay.EquipmentProfileValue).Selected = True
-            m_SensorTreeView.SelectedNodes(0).BringIntoView()
+            Dim sensorNode = m_SensorTreeView.GetNodeByKey(sensorToDisplay.EquipmentProfileValue)
+            If Not sensorNode Is Nothing Then
+                sensorNode.Selected = True
+                m_SensorTreeView.SelectedNodes(0).BringIntoView()
+            End If
         End Sub
 
         Private Sub UpdateTextEditorName()
