@@ -234,9 +234,10 @@ Namespace Edit.Events
       Inherits System.Windows.Forms.MouseEventArgs
 
       Sub New(e As System.Windows.Forms.MouseEventArgs, index As Enums.MouseInShape)
-         ' Copies button, clicks, position and wheel delta from e. MouseAtRegion is separate state
-         ' set through its property.
+         ' Copies button, clicks, position and wheel delta from e. MouseAtRegion starts from index
+         ' and can be changed through its property.
          MyBase.New(e.Button, e.Clicks, e.X, e.Y, e.Delta)
+         m_RegionIndex = index
       End Sub
 
       ' The mouse at which region. 
