@@ -101,9 +101,11 @@ Namespace Edit.Formats
         Protected Sub SetProperties(ByVal zoom As Single, ByVal Fonts() As Font, ByVal formats() As StringFormat)
             Dim _zoom As Single = IIf(True, 1.0, zoom)
             For Each Format As Graphics.Edit.Enums.Formats In System.Enum.GetValues(GetType(Graphics.Edit.Enums.Formats))
+                If Not m_Formats(Format) Is Nothing Then m_Formats(Format).Dispose()
                 m_Formats(Format) = CType(formats(Format).Clone, StringFormat)
             Next
             For Font As Integer = 1 To System.Enum.GetNames(GetType(Enums.Fonts)).Length - 1
+                If Not m_Fonts(Font) Is Nothing Then m_Fonts(Font).Dispose()
                 m_Fonts(Font) = Me.GetFont(Fonts(Font), FontSize * _zoom, Fonts(Font).Style)
             Next
         End Sub
