@@ -156,8 +156,9 @@ Namespace Edit.Formats
                 ' Sizes are stored as given, without snapping; setting an unchanged value does
                 ' nothing.
                 If m_Sizes(index) = value Then Exit Property
+                Dim oldValue As Size = m_Sizes(index)
                 m_Sizes(index) = value
-                RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs(Me, index.ToString(), m_Sizes(index), value))
+                RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs(Me, index.ToString(), oldValue, value))
             End Set
         End Property
         Public Property IsSnapOn As Boolean
@@ -1040,7 +1041,7 @@ Namespace Edit.Formats
         End Function
         Public Function GetSnapRectangle(ByVal rect As Rectangle) As Rectangle
             Dim snapedSize = GetSnapPoint(New Point(rect.Width, rect.Height))
-            Return New Rectangle(GetSnapPoint(rect.Location), New Size(snapedSize.X, rect.Height))
+            Return New Rectangle(GetSnapPoint(rect.Location), New Size(snapedSize.X, snapedSize.Y))
         End Function
         ''' <summary>
         ''' WinForms scrollbars reach only Maximum - LargeChange + 1, so LargeChange is added on top
@@ -1151,7 +1152,7 @@ Namespace Edit.Formats
             Return GetPoint(GetScrollPoint(CType(e, PointF)), PointConvertMode.FromZoom) - CType(Me(Locations.Page), Size)
         End Function
         Public Function WindowToPageF(ByVal e As Point) As PointF
-            Return CType(GetPoint(GetScrollPointf(e), PointConvertMode.FromZoom), PointF) - CType(Me(Locations.Page), Size)
+            Return GetPointF(GetScrollPointf(e), PointConvertMode.FromZoom) - CType(Me(Locations.Page), Size)
         End Function
 
         Public Function WindowToPage() As Point
@@ -1612,12 +1613,12 @@ Namespace Edit.Formats
             For i As Integer = 0 To deep + maximumPinValue
                 lowResultValue -= 1
                 Select Case lowResultValue
-                    Case lowValue - deep To lowValue
+                    Case lowValue - deep To lowValue - 1
                         array.Add(lowResultValue)
                 End Select
                 highResultValue += 1
                 Select Case highResultValue
-                    Case highValue To highValue + deep
+                    Case highValue + 1 To highValue + deep
                         array.Add(highResultValue)
                 End Select
             Next
@@ -1709,8 +1710,8 @@ Namespace Edit.Formats
         Private Function GetCenteredLocation(ByVal point As Point, ByVal childSize As Size, ByVal parentSize As Size) As Point
             Const CharmingFlaw As Integer = 0
             ' Halved with integer division before dividing by Percent.
-            Dim xCenter As Single = ((parentSize.Width - childSize.Width * Percent - IIf(m_HScrollbar.Visible, m_HScrollbar.Height, 0)) \ 2) / Percent
-            Dim yCenter As Single = ((parentSize.Height - childSize.Height * Percent - IIf(m_VScrollbar.Visible, m_VScrollbar.Width, 0)) \ 2) / Percent
+            Dim xCenter As Single = ((parentSize.Width - childSize.Width * Percent - IIf(m_VScrollbar.Visible, m_VScrollbar.Width, 0)) \ 2) / Percent
+            Dim yCenter As Single = ((parentSize.Height - childSize.Height * Percent - IIf(m_HScrollbar.Visible, m_HScrollbar.Height, 0)) \ 2) / Percent
             Return New Point(CInt(IIf(xCenter > CharmingFlaw, xCenter, point.X)), CInt(IIf(yCenter > CharmingFlaw, yCenter, point.Y)))
         End Function
     End Class
