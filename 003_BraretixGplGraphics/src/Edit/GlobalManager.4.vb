@@ -191,9 +191,9 @@ Partial Public Class GlobalManager
 
     Public Sub Refresh(region As RectangleF, g As System.Drawing.Graphics)
         If m_GraphEditor.InvokeRequired Then
-            ' BeginInvoke returns at once, so on a worker thread the drawing happens later on the
-            ' UI thread.
-            m_GraphEditor.BeginInvoke(New RefreshCallback(AddressOf Refresh), region, g)
+            ' Invoke blocks the calling thread until the UI thread has drawn, so g is still valid
+            ' while it is used.
+            m_GraphEditor.Invoke(New RefreshCallback(AddressOf Refresh), region, g)
             Return
         End If
 
