@@ -521,6 +521,9 @@ Partial Public Class GlobalManager
             If exp IsNot Nothing Then
                 Throw exp
             End If
+        Else
+            m_IsMouseDown = False
+            RaiseEvent MouseUp(Me, e)
         End If
 
     End Sub
