@@ -448,7 +448,7 @@ Namespace Edit
         Friend Sub ToggleCollapsibleBlockState(block As Blocks.Block)
             ' Selection is measured before the swap, because afterwards a different block object
             ' is shown.
-            Dim isselected As Boolean = (block Is m_SelectedShape OrElse block.ReferencedBlock Is m_SelectedShape)
+            Dim isselected As Boolean = (block Is m_SelectedShape OrElse (block.ReferencedBlock IsNot Nothing AndAlso block.ReferencedBlock Is m_SelectedShape))
             Dim expandedBlock As Blocks.Block = Nothing
             If block.ReferencedBlock IsNot Nothing Then
                 ' The block passed in may be either side of the pair. Whichever side is currently
