@@ -198,13 +198,13 @@ Public Class PrintDocument
       m_TransLocation = New PointF(m_Margins.Left / Percent, m_Margins.Top / Percent)
 
       ' Fill Pages.
-      Dim x As Single = 0
+      Dim x As Single = pageRect.X
       Dim y As Single
       Dim text As String = DirectCast(m_Manager.Document, Model.IDocument).Name
       ' The outer loop steps across columns and the inner loop steps down rows, so pages print
       ' column by column. The label shows (row, column), both 1-based.
       For j As Integer = 0 To verticalCount - 1
-         y = 0
+         y = pageRect.Y
          For i = 0 To horizontalCount - 1
             Dim bounds As Rectangle = New Rectangle(CInt(x), CInt(y), realPageSize.Width, realPageSize.Height)
             Dim pageItem As Page = New Page(bounds, $"{text} ({i + 1}, {j + 1})")
