@@ -545,12 +545,12 @@ Namespace Edit.Links
             Return False
         End Function
         Public Function GetFirstAvailableVertical(ByRef index As Integer(), ByRef topValue As Integer, ByRef bottomValue As Integer, ByRef solution As Integer, ByRef isLux As Boolean) As Boolean
-            Dim state As Availability = Availability.Unoccupied
+            Dim state As Boolean = False
             Dim hasLUX As Boolean = False
             Dim firstEncountered As Integer
             For Each i As Integer In index
                 If IsVerticalAvailable(i, topValue, bottomValue, state) Then
-                    If (state And Availability.ContourOccupied) <= 0 Then
+                    If Not state Then
                         If Not hasLUX Then
                             hasLUX = True
                             firstEncountered = i
@@ -875,13 +875,15 @@ Namespace Edit.Links
             ' The left and right ring columns extend one row past each end so they cover the
             ' corners. The top and bottom ring rows below span only the shape's own columns.
             For Each bound As Integer In {startIndexH - 1, endIndexH + 1}
-                For k = startIndexV - 1 To endIndexV + 1
+                If bound < 0 Then Continue For
+                For k = Math.Max(startIndexV - 1, 0) To endIndexV + 1
                     Me.m_VerticalFields(bound, k) = m_VerticalFields(bound, k) Or Me.ShapeContourOccupied
                     Me.m_HorizontalFields(bound, k) = m_HorizontalFields(bound, k) Or Me.ShapeContourOccupied
                 Next
 
             Next
             For Each bound As Integer In {startIndexV - 1, endIndexV + 1}
+                If bound < 0 Then Continue For
                 For k = startIndexH To endIndexH
                     Me.m_VerticalFields(k, bound) = m_VerticalFields(k, bound) Or Me.ShapeContourOccupied
                     Me.m_HorizontalFields(k, bound) = m_HorizontalFields(k, bound) Or Me.ShapeContourOccupied
@@ -1092,7 +1094,7 @@ Namespace Edit.Links
             If Me.IsValidLocation(port.PortLocation) Then
                 Dim ptIndex As Point = GetIndexPoint(port.PortLocation)
                 Me.UpdateHorizontalAvailability(ptIndex.Y, Math.Max(Me.m_HorizontalLowerBound, ptIndex.X - 1), ptIndex.X, Fields.PortOccupied)
-                Me.m_VerticalFields(ptIndex.X - 1, ptIndex.Y) = Me.m_VerticalFields(ptIndex.X - 1, ptIndex.Y) Or Fields.PortOccupied
+                Me.m_VerticalFields(Math.Max(Me.m_HorizontalLowerBound, ptIndex.X - 1), ptIndex.Y) = Me.m_VerticalFields(Math.Max(Me.m_HorizontalLowerBound, ptIndex.X - 1), ptIndex.Y) Or Fields.PortOccupied
             End If
         End Sub
 
