@@ -442,7 +442,7 @@ Namespace Edit.Links
                         list3.Insert(0, item)
 
                         If list3.Count > list2.Count Then
-                            list3.Remove(list3(list3.Count - 1))
+                            list3.RemoveAt(list3.Count - 1)
                         End If
 
                         If flag <> 0 Then
@@ -1074,14 +1074,15 @@ Namespace Edit.Links
                         Dim tmpLength = destinationRegion.PathSize + 2
                         Dim inputPort = link.InputPort
                         Dim ps = destinationRegion.IndexPathToNext
-                        ' The copy keeps the region's own points, because ConnectToInput moves
-                        ' path(0) and path(1) in place. They are restored once the link is built.
-                        Dim indexPath = CType(ps.Clone, Point())
 
                         If ps Is Nothing Then
                             link.InputPort.IndexPath = New Point() {Nothing}
                             Continue For
                         End If
+
+                        ' The copy keeps the region's own points, because ConnectToInput moves
+                        ' path(0) and path(1) in place. They are restored once the link is built.
+                        Dim indexPath = CType(ps.Clone, Point())
 
                         Dim path = Me.ConnectToInput(ps, m_GlobalManager.Fields.GetIndexPoint((inputPort.PortLocation)), 0)
 
@@ -1178,7 +1179,7 @@ Namespace Edit.Links
 
                 ' Each match moves both indexes down one, so a tail of repeated points shrinks to
                 ' one before the bend scan.
-                Do While (ps(upperIndex).Equals(ps(index)))
+                Do While (index >= 0 AndAlso ps(upperIndex).Equals(ps(index)))
                     index -= 1
                     upperIndex -= 1
                 Loop
@@ -1219,7 +1220,7 @@ Namespace Edit.Links
             If upperIndex > 1 Then
                 Dim index = upperIndex - 1
 
-                Do While ps(upperIndex).Equals(ps(index))
+                Do While index >= 0 AndAlso ps(upperIndex).Equals(ps(index))
                     index -= 1
                     upperIndex -= 1
                 Loop
