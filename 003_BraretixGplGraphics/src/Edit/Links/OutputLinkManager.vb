@@ -973,7 +973,7 @@ NEXT_CROSSING_PATH:
                         isFirstPathParentAtMiddle = True
                         Return True
                     ElseIf path2.Parent IsNot Me.Root AndAlso path2.Parent.Parent Is path1 Then
-                        If path2.Parent.HasChild(path2.Parent.Direction) OrElse path1.HasChild(path2.Parent.GetDualDirection) OrElse path1.Parent.NumberOfChildren + path2.NumberOfChildren > 3 Then
+                        If path2.Parent.HasChild(path2.Parent.Direction) OrElse path1.HasChild(path2.Parent.GetDualDirection) OrElse path2.Parent.NumberOfChildren + path1.NumberOfChildren > 3 Then
                             Return False
                         End If
                         isFirstPathParentAtMiddle = False
