@@ -175,7 +175,7 @@ Public Class RegionPath
                 ' If Turn.Y lies beyond both ends on the same side, the detour is added twice. For
                 ' example, From Y 50, To Y 100, Turn Y 20 gives signs -30 and -80, so 60 is added.
                 If (Math.Sign(Point(Enums.PointPositions.Turn).Y - Point(Enums.PointPositions.From).Y) * Math.Sign(Point(Enums.PointPositions.Turn).Y - Point(Enums.PointPositions.To).Y)) > 0 Then
-                    result += Math.Abs(Point(Enums.PointPositions.Turn).Y - Point(Enums.PointPositions.From).Y) * 2
+                    result += Math.Min(Math.Abs(Point(Enums.PointPositions.Turn).Y - Point(Enums.PointPositions.From).Y), Math.Abs(Point(Enums.PointPositions.Turn).Y - Point(Enums.PointPositions.To).Y)) * 2
                 End If
                 Return result
             Case Enums.RegionPathTypes.NoPathFound
@@ -484,9 +484,11 @@ Public Class RegionPath
                         m_TypeIndex = Enums.RegionPathTypes.Vertical
                     End If
             End Select
+            Return True
 
 
         End If
+        Return False
     End Function
 
     ''' <summary>
