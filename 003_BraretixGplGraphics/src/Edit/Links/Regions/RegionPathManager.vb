@@ -175,8 +175,8 @@ Namespace Edit.Links.Regions
             ' endVIndex. A negative value means that column is blocked, so no column is searched.
             Dim vertical As Integer = m_Fields.GetMaxIndexVertical(indexFrom, startVIndex, endVIndex)
             If vertical < 0 Then Return New Point(-1, -1)
-            Dim VIndexEndAutorized As Integer = IIf(directionFrom = Sides.Bottom, vertical, startVIndex)
-            Dim VIndexStartAutorized As Integer = IIf(directionFrom = Sides.Bottom, startVIndex, vertical)
+            Dim VIndexEndAutorized As Integer = IIf(directionFrom = Sides.Bottom, startVIndex, vertical)
+            Dim VIndexStartAutorized As Integer = IIf(directionFrom = Sides.Bottom, vertical, startVIndex)
 
             For horizontal As Integer = startIndex To endIndex Step IIf(endIndex > startIndex, 1, -1)
                 ' Each candidate's reach is measured from the far end back toward startVIndex.
@@ -197,7 +197,7 @@ Namespace Edit.Links.Regions
 
         ''' <summary>
         ''' Both ends of the U lie on the From side. The column span is converted to pixels as
-        ''' (left, width). If the columns map to pixels 72 and 24, the span is (24, 48). The region
+        ''' (left, right). If the columns map to pixels 72 and 24, the span is (24, 72). The region
         ''' is asked for its maximum extension over that span on the side given by
         ''' RegionRectangle.GetDualIndex, and the result is converted back to a row. Returns (row,
         ''' column), or (-1, -1).
@@ -212,7 +212,7 @@ Namespace Edit.Links.Regions
                                             m_Region.GetMaxIndexExtension(RegionRectangle.GetDualIndex(directionFrom),
                                                                           New Point(IIf(sHorizontalIndex <= eHorizontalIndex,
                                                                                         sHorizontalIndex, eHorizontalIndex),
-                                                                                    Math.Abs(sHorizontalIndex - eHorizontalIndex))))
+                                                                                    Math.Max(sHorizontalIndex, eHorizontalIndex))))
             Select Case directionFrom
                 Case Sides.Top
                     If startVIndex > endVIndex Then
@@ -815,7 +815,7 @@ Namespace Edit.Links.Regions
 
             Dim directionHorizontalIndex As Integer = IIf(startWidthIndex <= endWidthIndex, 1, -1)
 
-            Dim setpoint As Integer = verticalLowerBound + (verticalUpperBound \ 2)
+            Dim setpoint As Integer = verticalLowerBound + ((verticalUpperBound - verticalLowerBound) \ 2)
             Select Case setpoint
                 Case Is <= verticalLowerBound
                     Return GetAvailableIndexVertical(startWidthIndex, endWidthIndex, directionHorizontalIndex, verticalLowerBound, verticalUpperBound, 1)
@@ -826,6 +826,7 @@ Namespace Edit.Links.Regions
                     Dim bottom As Point = GetAvailableIndexVertical(startWidthIndex, endWidthIndex, directionHorizontalIndex, setpoint, verticalUpperBound, 1)
 
                     top.Y = GetValidNearestValue(top, bottom, setpoint)
+                    top.X += bottom.X
                     Return top
             End Select
         End Function
@@ -2009,7 +2010,7 @@ Namespace Edit.Links.Regions
                 Return RegionPathTypes.VerticalWithTurn Or RegionPathTypes.ContourOccupied
             End If
             If m_Fields.GetMaxIndexVertical(output.Left, output.Top, output.Bottom, rightVerticalUsedFree, verticalAvailable) AndAlso rightVerticalUsedFree >= horizontalPath Then
-                For i As Integer = horizontalPath To rightVerticalUsedFree Step -1
+                For i As Integer = horizontalPath To rightVerticalUsedFree
                     Select Case m_Fields.GetHorizontalAvailability(i, input.Left, output.Left)
                         Case Fields.Availability.Unoccupied
                             result(1) = New Point(output.Left, i)
