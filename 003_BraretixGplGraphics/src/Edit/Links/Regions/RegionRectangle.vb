@@ -395,7 +395,7 @@ Namespace Edit.Links.Regions
                                         [in] = m_GlobalManager.Fields.GetIndexPoint(subRegion.OutLocation)
                                         rect = Me.Bounds
                                         extRo = Me.GetExtensionRectangle(subRegion.OutLocation, rect, direction)
-                                        id = subRegion.GetMaxIndexExtension(direction, New Point(subRegion.Bounds.X, subRegion.Bounds.Width))
+                                        id = subRegion.GetMaxIndexExtension(direction, New Point(subRegion.Bounds.X, subRegion.Bounds.X + subRegion.Bounds.Width))
 
                                         ' The extension is stretched to the far edge id. Bottom
                                         ' example: Y 100, height 30, id 150 gives height 50. Top
@@ -409,8 +409,8 @@ Namespace Edit.Links.Regions
                                             If id < extRo.Y Then
                                                 extRo.Height = extRo.Height + extRo.Y - id
                                                 extRo.Y = id
-                                                extIndex = m_GlobalManager.Fields.GetIndexByValueHeight(extRo.Y + extRo.Height)
                                             End If
+                                            extIndex = m_GlobalManager.Fields.GetIndexByValueHeight(extRo.Y + extRo.Height)
                                         End If
 
                                         extRo = m_GlobalManager.Fields.GetIndexRectangle(extRo)
