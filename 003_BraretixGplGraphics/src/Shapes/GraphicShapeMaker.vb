@@ -95,28 +95,28 @@ Namespace Shapes
                                     ' one corner on FPm, lying inside the turn. A negative sweep
                                     ' runs counter-clockwise.
                                     Case Directions.EstNorth
-                                        Gr = New RectangleF(New Point(FPm.X, FPm.Y - length), New Size(length, length))
+                                        Gr = New RectangleF(New PointF(FPm.X, FPm.Y - length), New Size(length, length))
                                         path.AddLine(FPs, New PointF(FPm.X + length2, FPm.Y))
                                         path.AddArc(Gr, 90, 90)
                                         'hacemos punto de inicio
                                         FPs = New PointF(FPm.X, FPm.Y - length2)
 
                                     Case Directions.EstSouth
-                                        Gr = New RectangleF(New Point(FPm.X, FPm.Y), New Size(length, length))
+                                        Gr = New RectangleF(New PointF(FPm.X, FPm.Y), New Size(length, length))
                                         path.AddLine(FPs, New PointF(FPm.X + length2, FPm.Y))
                                         path.AddArc(Gr, 270, -90)
                                         'hacemos punto de inicio
                                         FPs = New PointF(FPm.X, FPm.Y + length2)
 
                                     Case Directions.NorthEst
-                                        Gr = New RectangleF(New Point(FPm.X, FPm.Y - length), New Size(length, length))
+                                        Gr = New RectangleF(New PointF(FPm.X, FPm.Y - length), New Size(length, length))
                                         path.AddLine(FPs, New PointF(FPm.X, FPm.Y - length2))
                                         path.AddArc(Gr, 180, -90)
                                         'hacemos punto de inicio
                                         FPs = New PointF(FPm.X + length2, FPm.Y)
 
                                     Case Directions.NorthWest
-                                        Gr = New RectangleF(New Point(FPm.X - length, FPm.Y - length), New Size(length, length))
+                                        Gr = New RectangleF(New PointF(FPm.X - length, FPm.Y - length), New Size(length, length))
                                         path.AddLine(FPs, New PointF(FPm.X, FPm.Y - length2))
                                         path.AddArc(Gr, 0, 90)
                                         'hacemos punto de inicio
@@ -126,28 +126,28 @@ Namespace Shapes
                                     ' 16: the line ends at (X, Y+8), and the arc from 180 to 270
                                     ' ends at (X+8, Y), which becomes FPs.
                                     Case Directions.SouthEst
-                                        Gr = New RectangleF(New Point(FPm.X, FPm.Y), New Size(length, length))
+                                        Gr = New RectangleF(New PointF(FPm.X, FPm.Y), New Size(length, length))
                                         path.AddLine(FPs, New PointF(FPm.X, FPm.Y + length2))
                                         path.AddArc(Gr, 180, 90)
                                         'hacemos punto de inicio
                                         FPs = New PointF(FPm.X + length2, FPm.Y)
 
                                     Case Directions.SouthWest
-                                        Gr = New RectangleF(New Point(FPm.X - length, FPm.Y), New Size(length, length))
+                                        Gr = New RectangleF(New PointF(FPm.X - length, FPm.Y), New Size(length, length))
                                         path.AddLine(FPs, New PointF(FPm.X, FPm.Y + length2))
                                         path.AddArc(Gr, 0, -90)
                                         'hacemos punto de inicio
                                         FPs = New PointF(FPm.X - length2, FPm.Y)
 
                                     Case Directions.WestNorth
-                                        Gr = New RectangleF(New Point(FPm.X - length, FPm.Y - length), New Size(length, length))
+                                        Gr = New RectangleF(New PointF(FPm.X - length, FPm.Y - length), New Size(length, length))
                                         path.AddLine(FPs, New PointF(FPm.X - length2, FPm.Y))
                                         path.AddArc(Gr, 90, -90)
                                         'hacemos punto de inicio
                                         FPs = New PointF(FPm.X, FPm.Y - length2)
 
                                     Case Directions.WestSouth
-                                        Gr = New RectangleF(New Point(FPm.X - length, FPm.Y), New Size(length, length))
+                                        Gr = New RectangleF(New PointF(FPm.X - length, FPm.Y), New Size(length, length))
                                         path.AddLine(FPs, New PointF(FPm.X - length2, FPm.Y))
                                         path.AddArc(Gr, 270, 90)
                                         'hacemos punto de inicio
