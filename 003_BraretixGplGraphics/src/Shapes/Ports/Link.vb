@@ -1231,7 +1231,7 @@ Namespace Shapes.Ports
                                                             outputIndex}
 
                                         Else
-                                            maxHVertOutput = i - 1
+                                            minHVertOutput = i + 1
                                         End If
 
                                 End Select
@@ -1459,14 +1459,14 @@ Namespace Shapes.Ports
 
                                         If fields.GetFirstAvailableVertical(GetIndexArray(maxInHVert, maxOutHOutput, maxOutHOutput + 1), _
                                                                                    i, inputIndex.Y, maxHVert) = False Then
-                                            minOutHInput = maxInHVert - 1
+                                            maxOutHOutput = maxInHVert - 1
                                             Continue For
                                         End If
                                     Else
                                         'NEED REVOLUTION
                                         If fields.GetFirstAvailableVerticalLuxe(GetIndexArray(maxInHVert, maxOutHOutput, maxOutHOutput + 1), _
                                                                                    i, inputIndex.Y, maxHVert) = False Then
-                                            minOutHInput = maxInHVert - 1
+                                            maxOutHOutput = maxInHVert - 1
                                             Continue For
                                         End If
                                     End If
@@ -2175,7 +2175,7 @@ Namespace Shapes.Ports
         Private Shared Function GetPathOutInNotOutIn(ByVal pointInput As Point, ByVal pointOutput As Point, ByVal rectInput As Rectangle, ByVal rectOutput As Rectangle, ByVal shapeList As ShapeCollection) As PointF()
             Dim p() As Drawing.PointF = Link.InitPointArray(pointInput, pointOutput)
 
-            p(3).Y = CInt(rectOutput.Y - ((rectOutput.Y) - (rectInput.Y + rectInput.Height)) \ 2)
+            p(3).Y = CInt(rectInput.Y - ((rectInput.Y) - (rectOutput.Y + rectOutput.Height)) \ 2)
             p(2).Y = p(3).Y
             Return p
         End Function
@@ -2251,7 +2251,7 @@ Namespace Shapes.Ports
                     p(2).Y = CInt(rectInput.Y - Link.MinDistance)
                     p(3).Y = p(2).Y
                     'REZRED
-                    p(3).X = CInt(rectOutput.X - ((rectOutput.X) - rectInput.X - rectInput.Height) \ 2)
+                    p(3).X = CInt(rectOutput.X - ((rectOutput.X) - rectInput.X - rectInput.Width) \ 2)
                     p(4).X = p(3).X
                     p(4).Y = CInt(rectOutput.Y + rectOutput.Height + Link.MinDistance)
                     p(5).Y = p(4).Y
@@ -2264,7 +2264,7 @@ Namespace Shapes.Ports
                     p(2).Y = CInt(rectInput.Y + rectInput.Height + Link.MinDistance)
                     p(3).Y = p(2).Y
                     'REZRED
-                    p(3).X = CInt(rectOutput.X - ((rectOutput.X) - rectInput.X - rectInput.Height) \ 2)
+                    p(3).X = CInt(rectOutput.X - ((rectOutput.X) - rectInput.X - rectInput.Width) \ 2)
                     p(4).X = p(3).X
                     p(4).Y = CInt(rectOutput.Y - Link.MinDistance)
                     p(5).Y = p(4).Y
@@ -2945,7 +2945,7 @@ Namespace Shapes.Ports
             Dim halfArcLen As Integer
 
             ' orging the path to connect with the left and rigreater in out port
-            points = Link.ArrangePath(points)
+            points = Link.ArrangePath(CType(points.Clone(), Drawing.PointF()))
             ' ArrangePath may return a longer array, so the bound is read only after it.
             Dim maxIndex As Integer = points.GetUpperBound(0)
             If roundCorner AndAlso maxIndex > 1 Then
