@@ -453,6 +453,7 @@ Public Class Shape
                 Dim old As Rectangle = GetBounds()
                 m_Rounder = value
                 m_Points = GetPolygon(old)
+                UpdateRegion()
                 RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs(Me, "Rounder"))
             End If
         End Set
@@ -502,7 +503,7 @@ Public Class Shape
             Return m_IsMouseTouched
         End Get
         Set(ByVal value As Boolean)
-            m_IsMouseTouched = True
+            m_IsMouseTouched = value
         End Set
     End Property
     Public Sub New(ByVal modelShape As Model.Shapes.Shape, ByVal manager As GlobalManager, ByVal rounder As Integer, _
@@ -1433,6 +1434,7 @@ Public Class Shape
                 Dim Window As Region = g.Clip()
                 Window.Exclude(r)
                 g.Clip = Window
+                Window.Dispose()
             End Using
         End Using
     End Sub
@@ -1452,6 +1454,7 @@ Public Class Shape
                 Dim Window As Region = g.Clip()
                 Window.Union(r)
                 g.Clip = Window
+                Window.Dispose()
             End Using
         End Using
     End Sub
