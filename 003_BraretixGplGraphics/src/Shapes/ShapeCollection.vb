@@ -100,7 +100,7 @@ Namespace Shapes
             RemoveHandler shapeOff.PropertyChanged, AddressOf m_Manager.OnPropertyChanged
 
             AddHandler shapeOn.PropertyChanged, AddressOf m_Manager.OnPropertyChanged
-            Add(shapeOn)
+            Insert(Me.IndexOf(shapeOff), shapeOn)
             Remove(shapeOff)
             shapeOn.Selected = selectedOff
 
