@@ -33,6 +33,7 @@ Namespace Shapes
         Private m_Format As StringFormat = New StringFormat(StringFormatFlags.LineLimit)
         Private m_ForeColor As Color
         Private m_Font As Font
+        Private m_ScaledFont As Font
 #End Region
 
 #Region "Properties "
@@ -224,12 +225,14 @@ Namespace Shapes
                 Case Else
                     Me.Font = modelShape.Font
             End Select
+            If Me.Font IsNot modelShape.Font Then m_ScaledFont = Me.Font
 
             ' This runs before the format is set, because it uses only Text, UseRtf and the port
             ' height.
             AdjustSize()
 
             'definimos el formato y obtenemos sus valores
+            m_Format.Dispose()
             m_Format = manager.FormatManager.GetFormatText
             ' This must come after m_Format is replaced, or the alignment would go into the
             ' discarded format.
@@ -288,6 +291,10 @@ Namespace Shapes
             'destruimos nuestros objetos
             If m_Font IsNot Nothing Then
                 m_Font = Nothing
+            End If
+            If m_ScaledFont IsNot Nothing Then
+                m_ScaledFont.Dispose()
+                m_ScaledFont = Nothing
             End If
             If m_Format IsNot Nothing Then
                 m_Format.Dispose()
@@ -454,7 +461,19 @@ Namespace Shapes
                     Me.Alignment = m_ShapeLink.Alignment
                     OnPropertyChanged(Me, e)
                 Case NameOf(Model.Shapes.TextShape.Font)
+                    Dim oldFont As Font = m_ScaledFont
+                    m_ScaledFont = Nothing
                     Me.Font = m_ShapeLink.Font
+                    If m_Font IsNot Nothing Then
+                        Select Case GlobalManager.SystemPDI.Y
+                            Case Is > 120
+                                m_ScaledFont = New Font(m_Font.FontFamily.Name, m_Font.Size - 2)
+                            Case Is > 96
+                                m_ScaledFont = New Font(m_Font.FontFamily.Name, m_Font.Size - 1)
+                        End Select
+                        If m_ScaledFont IsNot Nothing Then Me.Font = m_ScaledFont
+                    End If
+                    If oldFont IsNot Nothing Then oldFont.Dispose()
                     OnPropertyChanged(Me, e)
                 Case NameOf(Model.Shapes.TextShape.ForeColor)
                     Me.ForeColor = m_ShapeLink.ForeColor
