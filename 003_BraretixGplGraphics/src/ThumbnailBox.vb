@@ -113,11 +113,11 @@ Partial Public Class ThumbnailBox
     End Sub
 
     Public Function ShouldSerializeEditorRegionColor() As Boolean
-        Return Not (Me.m_EditorRegionColor.Equals(System.Drawing.Color.FromArgb(30, 255, 128, 0)))
+        Return Not (Me.m_EditorRegionColor.Equals(System.Drawing.Color.FromArgb(50, 0, 0, 255)))
     End Function
 
     Public Sub ResetEditorRegionColor()
-        Me.m_EditorRegionColor = System.Drawing.Color.FromArgb(30, 255, 128, 0)
+        Me.m_EditorRegionColor = System.Drawing.Color.FromArgb(50, 0, 0, 255)
     End Sub
 
     ''' <summary>In case of of <c>GraphEdit</c> replacement, new thumbnail values must be set.</summary>
@@ -131,6 +131,9 @@ Partial Public Class ThumbnailBox
         Me.m_EditorManager.ThumbnailBox = Me
         ' The overview draws with a clone set to thumbnail mode, so its page size and Percent can
         ' differ from the editor's.
+        If (Me.m_Manager IsNot Nothing) Then
+            Me.m_Manager.Dispose()
+        End If
         Me.m_Manager = value.GlobalManager.Clone
         Me.m_Manager.ThumnailMode = True
         ' A customised RegionColor overrides the current colour; the current colour is the
@@ -283,7 +286,7 @@ Partial Public Class ThumbnailBox
     End Sub
 
     ''' <summary>
-    ''' Called from Dispose. Each field is set to Nothing after disposal, so a second call does
+    ''' Called from Dispose. Each field is set to Nothing after release, so a second call does
     ''' nothing more.
     ''' </summary>
     Friend Sub CleanUp()
@@ -293,7 +296,6 @@ Partial Public Class ThumbnailBox
             Me.m_Manager = Nothing
         End If
         If (Me.m_EditorManager IsNot Nothing) Then
-            Me.m_EditorManager.Dispose()
             Me.m_EditorManager = Nothing
         End If
         If (Me.m_ColorManager IsNot Nothing) Then
@@ -351,7 +353,10 @@ Partial Public Class ThumbnailBox
     ''' <param name="sender">The object source of event</param>
     ''' <param name="e">The <c>PaintEventArgs</c> object returns to <c>Paint</c> event</param>
     Private Sub ThumbnailBox_Paint(sender As System.Object, e As System.Windows.Forms.PaintEventArgs) Handles PanelImage.Paint
-        ' Both managers must be set before the first paint.
+        ' Nothing is drawn until both managers are set.
+        If (Me.m_Manager Is Nothing OrElse Me.m_EditorManager Is Nothing) Then
+            Return
+        End If
         Me.m_Manager.PageLoaded = True
         Me.m_EditorManager.ImageManager.DrawThumbnail(Me.m_Manager, Me.m_EditorManager.Percent, e.Graphics)
     End Sub
@@ -361,7 +366,7 @@ Partial Public Class ThumbnailBox
         Select Case e.PropertyName
             Case "ThumbnailBounds"
                 ' changing size of thumbnail form and redraw image
-                Me.Size = Me.Size + (CType(e.NewValue, Size) + New Size(2, 2)) ' 2 is border size
+                Me.Size = CType(e.NewValue, Size) + New Size(2, 2) ' 2 is border size
                 OnRedrawImage(Nothing)
         End Select
     End Sub
