@@ -87,7 +87,7 @@ Public Class DefaultLayoutTreeNodeMultiSelector
         End If
     End Sub
 
-    Private Sub OnSelectedNodeRemoved(sender As Object, e As PowerListEventArgs(Of IDefaultLayoutTreeNode)) Handles m_SelectedNodes.Inserted
+    Private Sub OnSelectedNodeRemoved(sender As Object, e As PowerListEventArgs(Of IDefaultLayoutTreeNode)) Handles m_SelectedNodes.Removed
         If Me.InvokeRequired Then
             Me.BeginInvoke(Sub(s1, e1) OnSelectedNodeRemoved(s1, e1), sender, e)
             Exit Sub
