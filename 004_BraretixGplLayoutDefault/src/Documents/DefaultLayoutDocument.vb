@@ -130,7 +130,7 @@ Namespace Documents
 
             ' Entries are numbered by i, which only advances for non-null data, so written indices
             ' run from 0 without gaps.
-            info.AddValue("FileCount", files.Count)
+            info.AddValue("FileCount", files.Values.Where(Function(v) v IsNot Nothing).Count())
 
             Dim i As Integer = 0
 
