@@ -21,7 +21,7 @@ Namespace Documents.LayoutTree
 
 #Region " DisplayName (bNOV)"
 
-		Public Overrides ReadOnly Property DisplayName() As String
+		Protected Overrides ReadOnly Property DisplayName() As String
 			Get
 				Return CType(Model, ITemplate).Name
 			End Get
