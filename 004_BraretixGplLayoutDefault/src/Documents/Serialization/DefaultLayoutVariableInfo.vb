@@ -56,7 +56,7 @@ Namespace Documents.Serialization
                       variableBindings As IEnumerable(Of String))
             m_Variable = layoutVariable
             m_FullName = layoutVariable.FullName.Value
-            m_Bindings = DirectCast(variableBindings, List(Of String))
+            m_Bindings.AddRange(variableBindings)
         End Sub
 
         Protected Sub New(info As System.Runtime.Serialization.SerializationInfo,
