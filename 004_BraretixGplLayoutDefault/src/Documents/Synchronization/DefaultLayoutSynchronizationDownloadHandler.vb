@@ -209,7 +209,7 @@ Namespace Documents.Synchronization
       Try
         Me.m_DowloadInfo = Me.GetVariablesDownloadInfo()
       Catch ex As Exception
-        Throw New InvalidOperationException("Failed gathering download information.")
+        Throw New InvalidOperationException("Failed gathering download information.", ex)
       End Try
 
       ' Check for unknown variables
