@@ -49,7 +49,7 @@ Namespace Expressions
     Public Shared Sub TraverseAstNodeForVariableNames(node As SyntaxNode, foundNames As HashSet(Of String))
       If node.Type = SyntaxNodes.MemberExpression Then
 
-        ' A chain that cannot be spelled out yields Nothing, and its children are then not
+        ' A chain that cannot be spelled out yields Nothing, and its children are then
         ' searched.
         Dim varName = TraverseAstNodeForFullMemberName(node.As(Of MemberExpression))
 
@@ -58,6 +58,12 @@ Namespace Expressions
           ' Strips the prefix, e.g. "Variables.Room.Temp" becomes "Room.Temp". The outer member
           ' node is handled whole, so its inner parts are never added on their own.
           foundNames.Add(varName.Substring(VariablesScriptPrefix.Length, varName.Length - VariablesScriptPrefix.Length))
+        Else
+
+          For Each child In JavaScriptAstHelper.GetChildren(node)
+
+            TraverseAstNodeForVariableNames(child, foundNames)
+          Next child
         End If
 
       Else ' We check other nodes...
@@ -132,15 +138,15 @@ Namespace Expressions
       Dim newVarName As String = DefaultLayoutExpressionHelper.VariablesScriptPrefix & newVariableFullName
       ' The lookahead stops the match at a name boundary, so renaming "Room" leaves
       ' "Variables.Room2" untouched.
-      Dim pattern As String = oldVarName + String.Format("(?!{0})", "[_$a-zA-Z0-9]")
+      Dim pattern As String = String.Format("(?<!{0})", "[_$a-zA-Z0-9]") + Regex.Escape(oldVarName) + String.Format("(?!{0})", "[_$a-zA-Z0-9]")
 
-      Return New Braretix.Shared.Expressions.Expression(Regex.Replace(expression.Text, pattern, newVarName))
+      Return New Braretix.Shared.Expressions.Expression(Regex.Replace(expression.Text, pattern, newVarName.Replace("$", "$$")))
     End Function
 
     Public Shared Function IsExpressionReferringVariableName(expression As IExpression, variableFullName As String) As Boolean
       ' Unlike renaming, no "Variables." prefix is added here; the caller passes the text to look
       ' for.
-      Dim pattern As String = variableFullName + String.Format("(?!{0})", "[_$a-zA-Z0-9]")
+      Dim pattern As String = String.Format("(?<!{0})", "[_$a-zA-Z0-9]") + Regex.Escape(variableFullName) + String.Format("(?!{0})", "[_$a-zA-Z0-9]")
       Dim match = Regex.Match(expression.Text, pattern)
 
       Return match.Success
