@@ -132,6 +132,12 @@ Namespace Views
             End If
             ReloadTemplate()
         End Sub
+
+        Private Sub LayoutView_FormClosed(ByVal sender As Object, ByVal e As FormClosedEventArgs) Handles Me.FormClosed
+            If m_DocumentController IsNot Nothing AndAlso m_DocumentController.Document IsNot Nothing Then
+                RemoveHandler DirectCast(m_DocumentController.Document, INotifyPropertyChanged).PropertyChanged, AddressOf OnDocumentNameChanged
+            End If
+        End Sub
 #End Region 'Control Events
 
 #Region "Document Tools events"
