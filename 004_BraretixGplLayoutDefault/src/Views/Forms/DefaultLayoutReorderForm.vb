@@ -13,6 +13,8 @@ Public Class DefaultLayoutReorderForm
     Private WithEvents m_DrawFilter As New TreeViewDrawFilter
     Private m_Model As DefaultLayoutTree
 
+    Private Declare Function DestroyIcon Lib "user32.dll" (ByVal hIcon As IntPtr) As Boolean
+
     Private WithEvents m_HelpProvider As New Braretix.Win.Forms.HelpProvider
 #End Region
 
@@ -21,7 +23,16 @@ Public Class DefaultLayoutReorderForm
     Public Sub New(ByVal model As DefaultLayoutTree)
         InitializeComponent()
 
-        Me.Icon = Drawing.Icon.FromHandle(Braretix.Gpl.UI.GplApplication.GetApplicationImage("ReorderSmall").GetHicon)
+        Dim hIcon As IntPtr = Braretix.Gpl.UI.GplApplication.GetApplicationImage("ReorderSmall").GetHicon
+        Using tempIcon As Drawing.Icon = Drawing.Icon.FromHandle(hIcon)
+            Me.Icon = CType(tempIcon.Clone(), Drawing.Icon)
+        End Using
+        Try
+            DestroyIcon(hIcon)
+        Catch ex As EntryPointNotFoundException
+            ' No user32 (not Windows): the handle cannot be destroyed from here.
+        Catch ex As DllNotFoundException
+        End Try
 
         m_Model = model
         Me.utReorder.HideSelection = False
@@ -97,12 +108,14 @@ Public Class DefaultLayoutReorderForm
             Exit Sub
         End If
 
-        ' Move is reported for any node under the pointer. The highlight only moves to nodes that
-        ' accept the drop.
-        e.Effect = DragDropEffects.Move
-
+        ' Move is reported only for nodes that accept the drop, and the highlight follows them.
+        ' Any other node clears the highlight.
         If Me.CanDragAndDropNode(draggedTreeNode, hightLightedTreeNode) Then
+            e.Effect = DragDropEffects.Move
             m_DrawFilter.SetDropHighlightNode(hightLightedTreeNode, point)
+        Else
+            e.Effect = DragDropEffects.None
+            m_DrawFilter.ClearDropHighlight()
         End If
     End Sub
 
@@ -121,7 +134,7 @@ Public Class DefaultLayoutReorderForm
             hightLightedTreeNode = m_DrawFilter.DropHightLightNode
 
             ' Dropping a node onto itself does nothing. CanDragAndDropNode is checked again
-            ' because DragOver may leave an older highlight in place.
+            ' before any node is moved.
             If hightLightedTreeNode IsNot Nothing AndAlso hightLightedTreeNode IsNot Me.utReorder.SelectedNodes(0) AndAlso CanDragAndDropNode(draggedTreeNode, hightLightedTreeNode) Then
                 draggedNode = CType(draggedTreeNode.Tag, GenericLayoutNode)
                 highlightedNode = CType(hightLightedTreeNode.Tag, GenericLayoutNode)
