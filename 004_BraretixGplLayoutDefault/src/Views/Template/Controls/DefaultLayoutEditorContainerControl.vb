@@ -428,7 +428,7 @@ Namespace Views.Template.Controls
                                                                   ' The offset keeps several chosen variables in
                                                                   ' selection order. Starting at index 2 with three
                                                                   ' variables, they land at 2, 3 and 4.
-                                                                  Dim insertIndex = index + selectedCount
+                                                                  Dim insertIndex = If(index < 0, targetGroup.ChildNodes.Count, index + selectedCount)
                                                                   Dim editorInfo As New DefaultLayoutEditorNode
                                                                   editorInfo.VariableName.Value = [Variable].FullName.Value
 
