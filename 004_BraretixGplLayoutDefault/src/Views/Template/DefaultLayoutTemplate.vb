@@ -257,12 +257,12 @@ Public Class DefaultLayoutTemplate
 
     Private Sub BannerImageAdd_Click(sender As Object, e As EventArgs)
 
-        Dim imageOpenFileDialog = New OpenFileDialog
+        Using imageOpenFileDialog As New OpenFileDialog
 
         imageOpenFileDialog.Filter = "Images (*.png;*.jpg;*.bmp)|*.png;*.jpg;*.bmp"
         imageOpenFileDialog.Multiselect = False
 
-        If imageOpenFileDialog.ShowDialog <> DialogResult.None Then
+        If imageOpenFileDialog.ShowDialog = DialogResult.OK Then
             Try
                 Dim bitmap = ImageTools.GetBitmapFromFile(imageOpenFileDialog.FileName, Width, Height)
 
@@ -288,6 +288,7 @@ Public Class DefaultLayoutTemplate
                 'Does nothing
             End Try
         End If
+        End Using
     End Sub
 
     Private Sub BannerImageRemove_Click(sender As Object, e As EventArgs)
