@@ -180,10 +180,12 @@ Namespace Views.Template.Editors
 #Region "LayoutTemplate event handles"
 
         ''' <summary>
-        ''' Assumes SetupLayout was called with a model object. Only the three mode-dependent states
+        ''' Does nothing when SetupLayout was called without a model object. Only the three mode-dependent states
         ''' are reapplied; the colours do not depend on the display mode.
         ''' </summary>
         Protected Overridable Sub OnLayoutDisplayModeChanged(send As Object, e As EventArgs) Handles m_LayoutTemplate.DisplayModeChanged
+            If (ModelObject Is Nothing) Then Return
+
             ApplyModelVisible(ModelObject.Visible.Value)
             ApplyModelEnabled(ModelObject.[Enabled].Value)
             ApplyModelReadOnly(ModelObject.[ReadOnly].Value)
