@@ -64,6 +64,7 @@ Namespace Views.Template.Editors
             End Get
         End Property
 
+        <Browsable(False), DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)> _
         Public ReadOnly Property ModelObject As DefaultLayoutEditorNode Implements IDefaultLayoutPropertyEditor.ModelObject
             Get
                 Return Me.m_ModelObject
@@ -185,9 +186,12 @@ Namespace Views.Template.Editors
 
         ''' <summary>
         ''' Only visible, enabled and read-only depend on the display mode, so the colours are not
-        ''' reapplied. SetupLayout must already have set a non-null model object.
+        ''' reapplied. Nothing is applied when SetupLayout set no model object.
         ''' </summary>
         Protected Overridable Sub OnLayoutDisplayModeChanged(send As Object, e As EventArgs) Handles m_LayoutTemplate.DisplayModeChanged
+            If Me.ModelObject Is Nothing Then
+                Return
+            End If
             'By default, we update the "visible", "enabled" and "readonly" properties,
             'since in any case an editor is always at least visible, enabled and writable,
             'except if the layout sheet specifies it within the layout's display configuration
@@ -424,8 +428,8 @@ Namespace Views.Template.Editors
 
             'Only expose the layout model's properties
             For Each descriptor As PropertyDescriptor In allProperties
-                ' The public ModelObject property also matches this pattern, so it is listed too.
-                ' Properties are matched by name only; their Browsable attributes are not checked.
+                ' The public ModelObject property also matches this pattern. It is kept out of the
+                ' grid by its Browsable(False) attribute, when the caller filters on that attribute.
                 If descriptor.Name Like "Model*" Then
                     modelProperties.Add(descriptor)
                 End If
