@@ -223,6 +223,7 @@ Namespace Views.Template.Editors
 		''' mode and are left alone.
 		''' </summary>
 		Private Sub SetLayoutDisplayMode(displayMode As DefaultLayoutDisplayMode)
+			If Me.ModelObject Is Nothing Then Return
 			Me.ApplyModelVisible(Me.ModelObject.Visible.Value)
 			Me.ApplyModelEnabled(Me.ModelObject.Enabled.Value)
 			Me.ApplyModelReadOnly(Me.ModelObject.ReadOnly.Value)
