@@ -45,6 +45,7 @@ Namespace Views.Template.Editors
             End Get
         End Property
 
+        <Browsable(False), DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)> _
         Public ReadOnly Property ModelObject As DefaultLayoutEditorNode Implements IDefaultLayoutPropertyEditor.ModelObject
             Get
                 Return Me.m_ModelObject
@@ -163,10 +164,11 @@ Namespace Views.Template.Editors
 
         ''' <summary>
         ''' Only visibility, enabled and read-only depend on the display mode, so the colours are
-        ''' not reapplied. ModelObject must be set, and m_ManualChange is not raised here.
+        ''' not reapplied. Nothing is applied without a ModelObject, and m_ManualChange is not raised here.
         ''' </summary>
         Protected Overridable Sub OnLayoutDisplayModeChanged(ByVal send As Object, ByVal e As EventArgs) Handles m_LayoutTemplate.DisplayModeChanged
 
+            If Me.ModelObject Is Nothing Then Return
             Me.ApplyModelVisible(Me.ModelObject.Visible.Value)
             Me.ApplyModelEnabled(Me.ModelObject.Enabled.Value)
             Me.ApplyModelReadOnly(Me.ModelObject.ReadOnly.Value)
