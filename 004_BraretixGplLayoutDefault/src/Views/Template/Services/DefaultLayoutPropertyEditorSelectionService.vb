@@ -65,7 +65,7 @@ Namespace Views.Template.Services
                 hasSelectionChanged = True
                 Dim parentEditor As CompositePropertyEditor = FindParentPropertyEditor(Of CompositePropertyEditor)(editor)
                 If parentEditor IsNot Nothing Then
-                    parentEditor.BackColor = Color.White
+                    parentEditor.BackColor = NoSelectionColor
                 End If
             Next
 
@@ -80,8 +80,8 @@ Namespace Views.Template.Services
             Dim hasSelectionChanged As Boolean = False
             Dim editorAlreadySelected As Boolean = False
 
-            ' Editors leaving the selection lose their highlight. The kept editor is skipped so
-            ' its highlight is not cleared and set again.
+            ' Editors leaving the selection lose their highlight. The kept editor is skipped here,
+            ' and its ancestor is highlighted again below because a leaving editor may share it.
             For Each e In m_SelectedEditors
                 ' If the editor is already selected, do not reset the selection.
                 If e Is editor Then
@@ -102,10 +102,10 @@ Namespace Views.Template.Services
             ' Selecting the editor that is already the only selection raises no event.
             If Not editorAlreadySelected Then
                 hasSelectionChanged = True
-                Dim newSelectedEditor As CompositePropertyEditor = FindParentPropertyEditor(Of CompositePropertyEditor)(editor)
-                If newSelectedEditor IsNot Nothing Then
-                    newSelectedEditor.BackColor = SelectionColor
-                End If
+            End If
+            Dim newSelectedEditor As CompositePropertyEditor = FindParentPropertyEditor(Of CompositePropertyEditor)(editor)
+            If newSelectedEditor IsNot Nothing Then
+                newSelectedEditor.BackColor = SelectionColor
             End If
 
             If hasSelectionChanged Then
@@ -114,8 +114,8 @@ Namespace Views.Template.Services
         End Sub
 
         ''' <summary>
-        ''' Works like the single-editor overload. Editors present in both the old and the new
-        ''' selection keep their highlight untouched.
+        ''' Works like the single-editor overload. Every editor of the new selection gets its
+        ''' ancestor highlighted again, since a leaving editor may share it.
         ''' </summary>
         Public Sub SetSelection(ByVal editors As IList(Of PropertyEditor)) Implements IPropertyEditorSelectionService.SetSelection
             Dim hasSelectionChanged As Boolean = False
@@ -142,10 +142,10 @@ Namespace Views.Template.Services
             For Each e In editors
                 If Not editorsAlreadySelected.Contains(e) Then
                     hasSelectionChanged = True
-                    Dim newSelectedEditor As CompositePropertyEditor = FindParentPropertyEditor(Of CompositePropertyEditor)(e)
-                    If newSelectedEditor IsNot Nothing Then
-                        newSelectedEditor.BackColor = SelectionColor
-                    End If
+                End If
+                Dim newSelectedEditor As CompositePropertyEditor = FindParentPropertyEditor(Of CompositePropertyEditor)(e)
+                If newSelectedEditor IsNot Nothing Then
+                    newSelectedEditor.BackColor = SelectionColor
                 End If
             Next
 
@@ -189,10 +189,9 @@ Namespace Views.Template.Services
 
             If editorAlreadySelected Then
                 hasSelectionChanged = True
-                ' The shared ancestor loses its colour even if another selected editor sits under
-                ' it.
+                ' The ancestor keeps its colour while another selected editor sits under it.
                 Dim parentEditor As CompositePropertyEditor = FindParentPropertyEditor(Of CompositePropertyEditor)(editor)
-                If parentEditor IsNot Nothing Then
+                If parentEditor IsNot Nothing AndAlso Not m_SelectedEditors.Any(Function(s) FindParentPropertyEditor(Of CompositePropertyEditor)(s) Is parentEditor) Then
                     parentEditor.BackColor = NoSelectionColor
                 End If
             End If
