@@ -100,7 +100,7 @@ Namespace Views.Template.Services
 
             ' Récupère toutes les valeurs de widht afin de déterminer la valeur max.
             For Each propertyEditor As PropertyEditor In propertyEditorList
-                If (propertyEditor.PropertyNameLabel.PreferredWidth > maxWidth) Then
+                If (propertyEditor.PropertyNameLabel.PreferredWidth + ControlContainerSpacing > maxWidth) Then
                     ' Adds the spacing to the label width. A preferred width of 80 gives 100.
                     maxWidth = propertyEditor.PropertyNameLabel.PreferredWidth + ControlContainerSpacing
                 End If
