@@ -469,7 +469,7 @@ Namespace Model.Configuration.IP.MBus
 				point.Id.Save()
 
 				Exit Do
-			Loop While point.Id.Value = 0
+			Loop While point.Id.Value <= 0
 		End Sub
 #End Region
 
