@@ -67,7 +67,7 @@ Namespace Model.Configuration.IP.MBus
 
                     point.Index.Value = CInt(XmlTools.GetAttributeValue(point.Index.Name, pointNode, point.Index.DefaultValue))
 
-                    point.FunctionField.Value = CType(CInt(XmlTools.GetAttributeValue(point.FunctionField.Name, pointNode, point.Name.DefaultValue)), MBusPointFunctionField)
+                    point.FunctionField.Value = CType(CInt(XmlTools.GetAttributeValue(point.FunctionField.Name, pointNode, point.FunctionField.DefaultValue)), MBusPointFunctionField)
 
                     point.Tariff.Value = CInt(XmlTools.GetAttributeValue(point.Tariff.Name, pointNode, point.Tariff.DefaultValue))
 
@@ -82,7 +82,7 @@ Namespace Model.Configuration.IP.MBus
                     ' its default. Example: "1A" gives 26.
                     If NumericRepresentationHelper.TryParseNumber(vifStr, NumericRepresentation.Hexadecimal, parseVifValue) Then
                         If parseVifValue > &HFFL Then
-                            point.Vif.Value = CByte(vifStr)
+                            point.Vif.Value = CByte(&HFF)
                         Else
                             point.Vif.Value = CByte(parseVifValue)
                         End If
