@@ -25,7 +25,7 @@ Namespace Model.Configuration.IP.MBus
         Public Shared Function ConvertManufacturerIdFromString(id As String) As UInt16
             ' Lower case is accepted. Any other length or invalid characters throw
             ' ArgumentException before conversion.
-            id = id.ToUpper()
+            id = id.ToUpperInvariant()
             ValidateManufacturerIdString(id)
             If id.Length = 3 Then
                 Return CUShort(((AscW(id(0)) - 64) << 10) + ((AscW(id(1)) - 64) << 5) + (AscW(id(2)) - 64))
@@ -35,7 +35,7 @@ Namespace Model.Configuration.IP.MBus
         End Function
 
         Public Shared Sub ValidateManufacturerIdString(ByVal id As String)
-            id = id.ToUpper()
+            id = id.ToUpperInvariant()
             If id.Length = 3 Then
                 If Not IsValidChar(id(0)) OrElse Not IsValidChar(id(1)) OrElse Not IsValidChar(id(2)) Then
                     Throw New ArgumentException("Manufacturer ID characters must all be letters or 4 hexadecimal characters (0-9, A-F).")
@@ -52,7 +52,7 @@ Namespace Model.Configuration.IP.MBus
         End Sub
 
         Private Shared Function IsValidChar(c As Char) As Boolean
-            Return Char.IsLetter(c) AndAlso Char.IsUpper(c)
+            Return c >= "A"c AndAlso c <= "Z"c
         End Function
 
     End Class
