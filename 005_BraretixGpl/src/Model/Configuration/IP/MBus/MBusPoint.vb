@@ -400,12 +400,12 @@ Namespace Model.Configuration.IP.MBus
 
       ''' <summary>
       ''' In raw VIF mode unitId is read as an EngineeringUnits value, and the name is built from
-      ''' its group name and short name. If VifeUnit is none, the plain default name is used.
+      ''' its group name and short name. If unitId is none, the plain default name is used.
       ''' </summary>
       Private Function GetDefaultPointName(ByVal unitId As Integer) As String
          If IsStandardVifSelected Then
             Return MBusPointUnitManager.GetUnitProgrammaticName(unitId)
-         ElseIf VifeUnit.Value <> EngineeringUnits.none Then
+         ElseIf CType(unitId, EngineeringUnits) <> EngineeringUnits.none Then
             Dim unitDefinition = UnitsManager.GetUnit(CType(unitId, EngineeringUnits))
             Return MBusPointUnitManager.FixProgrammaticName(unitDefinition.Group.Name & " " & unitDefinition.ShortName)
          Else
