@@ -24,9 +24,9 @@ Namespace Model.Configuration.IP.MBus
                                                                  ' ignoring case, with null treated as empty, so "0a"
                                                                  ' matches "0A".
                                                                  Dim pointVifMatch As Boolean = If(pointInfo.IsStandardVifSelected, p.Unit.Value = pointInfo.Unit, p.Vif.Value = pointInfo.VIF AndAlso String.Equals(If(p.Vife.Value, String.Empty), If(pointInfo.VIFE, String.Empty), StringComparison.CurrentCultureIgnoreCase))
-                                                                 ' AdditionalInfo is compared whether or not the
+                                                                 ' AdditionalInfo is compared only when the
                                                                  ' standard VIF is selected.
-                                                                 Dim pointAdditionalInfoMatch As Boolean = p.AdditionalInfo.Value = pointInfo.AdditionalInfo
+                                                                 Dim pointAdditionalInfoMatch As Boolean = Not pointInfo.IsStandardVifSelected OrElse p.AdditionalInfo.Value = pointInfo.AdditionalInfo
 
                                                                  Return indexMatch AndAlso
                                                                         functionFieldMatch AndAlso
