@@ -149,9 +149,9 @@ Namespace Model.Configuration.IP.MBus
             Dim unitInfo As MBusPointUnitInfo = GetUnitInfo(unitId)
 
             If Not unitInfo Is Nothing Then
-                ' When the unit has additional info, additionalInfoId must lie within 1..member
-                ' count.
-                If additionalInfoId > 0 AndAlso unitInfo.HasAdditionalInfo Then
+                ' When the unit has additional info, additionalInfoId is used only when it lies
+                ' within 1..member count.
+                If additionalInfoId > 0 AndAlso unitInfo.HasAdditionalInfo AndAlso additionalInfoId <= unitInfo.AdditionalInfoMembers.Count Then
                     unitName = unitInfo.AdditionalInfoMembers(additionalInfoId - 1).Name + " - " + unitInfo.EngineeringUnit.ShortName
                 Else
                     unitName = unitInfo.EngineeringUnit.Group.Name + " - " + unitInfo.EngineeringUnit.ShortName
