@@ -72,6 +72,10 @@ Namespace Network.Data.MBus
                     Dim message = String.Format("Internal server error reading M-Bus devices from '{0}' cache.", device.Name)
                     Logger.Debug(message, restException.InnerException)
                     Throw New Exception(message, restException.InnerException)
+                Else
+                    Dim message = String.Format("Unknown error reading M-Bus devices from '{0}' cache.", device.Name)
+                    Logger.Debug(message, restException)
+                    Throw New Exception(message, restException)
                 End If
 
             Catch ex As Exception
@@ -88,8 +92,8 @@ Namespace Network.Data.MBus
         End Sub
 
         Private Function IsAlreadyInCollection(ByVal deviceInfo As MBusDeviceInfo) As Boolean
-            ' CInt throws OverflowException for a secondary address above Integer.MaxValue.
-            Return FindDeviceInfo(deviceInfo.ManufacturerId, CInt(deviceInfo.SecondaryAddress)) IsNot Nothing
+            ' The full unsigned secondary address is compared, with no conversion to Integer.
+            Return Me.Any(Function(anyInfo As MBusDeviceInfo) anyInfo.ManufacturerId = deviceInfo.ManufacturerId AndAlso anyInfo.SecondaryAddress = deviceInfo.SecondaryAddress)
         End Function
 
         Public Function FindDeviceInfo(ByVal manufacturerId As UShort, ByVal secondaryAddress As Integer) As MBusDeviceInfo
@@ -239,6 +243,10 @@ Namespace Network.Data.MBus
                     Dim message = String.Format("Internal server error reading M-Bus device '{0}' from '{1}' cache.", ToString(), device.Name)
                     Logger.Debug(message, restException.InnerException)
                     Throw New Exception(message, restException.InnerException)
+                Else
+                    Dim message = String.Format("Unknown error reading M-Bus device '{0}' from '{1}' cache.", ToString(), device.Name)
+                    Logger.Debug(message, restException)
+                    Throw New Exception(message, restException)
                 End If
 
             Catch ex As Exception
