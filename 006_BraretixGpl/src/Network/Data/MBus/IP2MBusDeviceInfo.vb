@@ -135,6 +135,8 @@ Namespace Network.Data.MBus
 					MyBase.Logger.Debug(messageText, ex.InnerException)
 					Throw New Exception(messageText, ex.InnerException)
 				End If
+
+				Throw
 			Catch ex As Exception
 				Dim messageText = String.Format("Unknown error reading M-Bus device '{0}' from '{1}' cache.", Me, device.Name)
 
