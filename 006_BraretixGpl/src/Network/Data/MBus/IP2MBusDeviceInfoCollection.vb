@@ -66,6 +66,11 @@ Public Class IP2MBusDeviceInfoCollection
                 Dim errorMessage As String = String.Format("Internal server error reading M-Bus devices from '{0}' cache.", DirectCast(device, INetworkObject).Name)
                 Logger.Debug(errorMessage, ex.InnerException)
                 Throw New Exception(errorMessage, ex.InnerException)
+
+            Else
+                Dim errorMessage As String = String.Format("Unknown error reading M-Bus devices from '{0}' cache.", DirectCast(device, INetworkObject).Name)
+                Logger.Debug(errorMessage, ex)
+                Throw New Exception(errorMessage, ex)
             End If
 
         Catch ex As Exception
