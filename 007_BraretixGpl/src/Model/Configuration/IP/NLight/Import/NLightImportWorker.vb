@@ -75,8 +75,10 @@ Namespace Model.Configuration.IP.NLight.Import
 				' that ImportAsync accepts a new request, then sets the state to Idle.
 				m_Task.ContinueWith(
 					Sub()
-						DisposeTask()
-						SetState(NLightImportWorkerState.Idle)
+						SyncLock Me
+							DisposeTask()
+							SetState(NLightImportWorkerState.Idle)
+						End SyncLock
 					End Sub
 				)
 				' Raised on the caller's thread while the lock is held. The continuation's
@@ -100,7 +102,7 @@ Namespace Model.Configuration.IP.NLight.Import
 					If Not m_CancellationTokenSource.IsCancellationRequested Then
 						m_CancellationTokenSource.Cancel()
 					End If
-					If waitTimeout.Milliseconds > 0 Then
+					If waitTimeout > TimeSpan.Zero Then
 						Try
 							' Wait throws when the task faulted or was canceled. That exception is
 							' caught here and the call returns False.
@@ -191,9 +193,8 @@ Namespace Model.Configuration.IP.NLight.Import
 				End If
 
 				CreateTask(request)
+				Return m_Task
 			End SyncLock
-
-			Return m_Task
 		End Function
 
 		''' <summary>
