@@ -163,7 +163,7 @@ Namespace Model.Configuration.IP.NLight
                     autoDeleteIfNotRecreated = True
                 Else
                     'remove relation from the collection that need to be removed
-                    relationsToRemove.RemoveAll(Function(r) r.ToResource.Index = objectToConfigure.Index)
+                    relationsToRemove.RemoveAll(Function(r) r.ToResource.Index = objectToConfigure.Index AndAlso r.ToResource.GetType() Is objectToConfigure.GetType())
                 End If
 
                 Try
