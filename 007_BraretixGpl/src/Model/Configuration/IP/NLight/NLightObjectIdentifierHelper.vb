@@ -109,7 +109,7 @@ Namespace Model.Configuration.IP.NLight
             Next
             ' Ranges shared by several features are tried once; when ranges overlap, the first in
             ' Enum.GetValues order wins.
-            Dim range = minMaxRanges.FirstOrDefault(Function(r) identifier >= r.Item1 AndAlso identifier < r.Item2)
+            Dim range = minMaxRanges.FirstOrDefault(Function(r) identifier >= r.Item1 AndAlso identifier <= r.Item2)
             If range IsNot Nothing Then
                 ' Example: 100512 in a range starting at 100000 gives owner 5 and feature offset
                 ' 12.
