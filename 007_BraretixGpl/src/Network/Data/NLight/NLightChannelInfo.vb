@@ -22,8 +22,8 @@ Public Class NLightChannelInfo
 
     Public Sub ReadFromXmlNode(ByVal node As XmlNode)
         ' One Try covers every field, and fields are set in the order below. A non-numeric
-        ' ChannelNumber stops the read there, leaving ChannelType, UniqueId and ZoneId at their
-        ' defaults, and the caller still gets the half-filled object.
+        ' ChannelNumber stops the read there, and the exception is passed on to the caller
+        ' rather than leaving a half-filled object.
         Try
             Dim resourceNode As XmlNode = node.SelectSingleNode("ResourceNumber")
             Dim hexIdNode As XmlNode = node.SelectSingleNode("HexID")
@@ -68,6 +68,7 @@ Public Class NLightChannelInfo
                 Me.ZoneId = zoneIdNode.InnerText
             End If
         Catch ex As Exception
+            Throw
         End Try
     End Sub
 
