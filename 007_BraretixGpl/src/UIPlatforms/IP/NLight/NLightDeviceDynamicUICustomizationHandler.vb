@@ -237,12 +237,13 @@ Namespace UIPlatforms.IP.NLight
             End If
 
             Dim deviceInfoList = New NLightDeviceInfoCollection()
-            ' A failed read is not reported here. If it leaves the collection empty, the user gets
-            ' the "No nLight devices available." message below.
+            ' A failed read is reported and logged, and ends the selection.
             Try
                 deviceInfoList.ReadFromDevice(project.DevicePlatform.Device)
             Catch ex As Exception
                 ' Case for the devices having a bad Manifest.
+                OnNLightDeviceResourceUpdateError(ex)
+                Return
             End Try
 
             If deviceInfoList.Count = 0 Then
