@@ -190,7 +190,7 @@ Public Class NLightDisplayableDeviceResourceGroup
                         ' While the device is in a batch update, the move is deferred to
                         ' BatchUpdateFinished. Only the first old model per device is kept, so A
                         ' to B to C inside one update gives a single move from A to C.
-                        If Not m_InUpdateModelChangedDevicesResources.ContainsKey(CType(e.Resource, NLightDeviceResource)) Then m_InUpdateModelChangedDevicesResources.Add(CType(e.Resource, NLightDeviceResource), e.OldValue)
+                        If Not m_InUpdateModelChangedDevicesResources.ContainsKey(CType(e.Resource, NLightDeviceResource)) Then m_InUpdateModelChangedDevicesResources.Add(CType(e.Resource, NLightDeviceResource), e.RootEvent.OldValue)
                     End If
                 End If
             End If
@@ -407,7 +407,7 @@ Public Class NLightDisplayableDeviceResourceGroup
         Dim newDisplayedDeviceResource = AddDeviceToDisplayableObjects(deviceResource, newModel)
         If isSelected Then Me.TreeManager.RequestSelection(newDisplayedDeviceResource)
 
-        If DisplayedDeviceResource IsNot Nothing Then
+        If DisplayedDeviceResource IsNot Nothing AndAlso DisplayedDeviceResource IsNot newDisplayedDeviceResource Then
             DisplayedDeviceResource.Parent.DisplayableObjects.Remove(DisplayedDeviceResource)
             DisplayedDeviceResource.Dispose()
             Dim ModelDisplayableObject As Braretix.Network.Win.ObjectTree.DisplayableObjectGroup = DirectCast(DisplayedDeviceResource.Parent, Braretix.Network.Win.ObjectTree.DisplayableObjectGroup)
@@ -480,11 +480,12 @@ Public Class NLightDisplayableDeviceResourceGroup
 
         Dim availableDevices As New NLightDeviceInfoCollection()
         Try
-            ' Any exception from the read is discarded. The number of entries the collection holds
-            ' afterwards decides whether the import goes on.
+            ' An exception from the read is reported and stops the import. The number of entries
+            ' the collection holds afterwards decides whether the import goes on.
             availableDevices.ReadFromDevice(Me.ResourceManager.Project.DevicePlatform.Device)
         Catch ex As Exception
-
+            MessageBox.Show(ex.Message, ApplicationInformation.ApplicationName, MessageBoxButtons.OK, MessageBoxIcon.Error)
+            Exit Sub
         End Try
 
         If availableDevices.Count = 0 Then
