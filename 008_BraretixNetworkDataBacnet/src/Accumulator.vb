@@ -83,7 +83,7 @@ Public Class Accumulator
     ''' <value></value>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    <PropertyIdentifier(PropertyIdentifier.Scale), AsnTagNumber(186)> Private m_Scale As GenericBacnetProperty(Of Scale)
+    <PropertyIdentifier(PropertyIdentifier.Scale), AsnTagNumber(187)> Private m_Scale As GenericBacnetProperty(Of Scale)
 
 
     ''' <summary>
@@ -98,7 +98,7 @@ Public Class Accumulator
     ''' </summary>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    <PropertyIdentifier(PropertyIdentifier.Prescale), AsnTagNumber(188), AsnOptional()> Private m_Prescale As GenericBacnetProperty(Of Prescale)
+    <PropertyIdentifier(PropertyIdentifier.Prescale), AsnTagNumber(185), AsnOptional()> Private m_Prescale As GenericBacnetProperty(Of Prescale)
 
     ''' <summary>
     ''' Get or set the maximum possible present-value.
@@ -234,7 +234,7 @@ Public Class Accumulator
     ''' The ProfileName property, of type CharacterString, is a given name which can be used to identify the vendor-specific functionality of programmable objects. 
     ''' </summary>
     ''' <remarks></remarks>
-    <PropertyIdentifier(PropertyIdentifier.ProfileName), AsnTagNumber(167), ReadOnce(), AsnOptional()> Private m_ProfileName As GenericBacnetProperty(Of String)
+    <PropertyIdentifier(PropertyIdentifier.ProfileName), AsnTagNumber(168), ReadOnce(), AsnOptional()> Private m_ProfileName As GenericBacnetProperty(Of String)
 
 #End Region 'BACnet properties
 
