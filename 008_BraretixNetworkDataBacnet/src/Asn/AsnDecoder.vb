@@ -336,7 +336,8 @@ Namespace Asn
       ' The boxed type follows the byte count: more than 4 bytes gives UInt64, 3 to 4 gives
       ' UInt32, and 0 to 2 gives UInt16.
       If tag.DataLength > 4 Then
-        Return Convert.ToUInt64(BinaryConverter.ToInt64(tag.Data, 0, tag.DataLength, Endianness.BigEndian))
+        ' ToUInt64 returns an Int64, negative for 8 bytes whose top bit is set, so its bits are taken as they are.
+        Return BitConverter.ToUInt64(BitConverter.GetBytes(BinaryConverter.ToUInt64(tag.Data, 0, tag.DataLength, Endianness.BigEndian)), 0)
       ElseIf tag.DataLength > 2 Then
         Return Convert.ToUInt32(BinaryConverter.ToUInt64(tag.Data, 0, tag.DataLength, Endianness.BigEndian))
       Else
