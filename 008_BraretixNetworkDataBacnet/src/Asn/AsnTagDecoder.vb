@@ -44,8 +44,8 @@ Namespace Asn
         ''' <param name="data">The data.</param>    
         Private Function Decode(ByVal data As MemoryStream) As AsnTagInfo
 
-            ' The synthetic root, numbered -1, collects the top-level tags. The value returned is
-            ' the root only when every opening tag has been closed.
+            ' The synthetic root, numbered -1, collects the top-level tags. The root is returned
+            ' only when every opening tag has been closed; otherwise an exception is thrown.
             Me.m_CurrentOpenedTag = New AsnTagInfo(-1, AsnTagType.RootTag)
             Me.m_Data = data
 
@@ -59,6 +59,10 @@ Namespace Asn
                     Exit While
                 End If
             End While
+
+            If Not Me.m_CurrentOpenedTag.TagType = AsnTagType.RootTag Then
+                Throw New InvalidAsnTagException(String.Format("Unexpected end of data at position {0}. Tag {1} is not closed.", Me.m_Data.Position, Me.m_CurrentOpenedTag.TagNumber))
+            End If
 
             Return Me.m_CurrentOpenedTag
         End Function
