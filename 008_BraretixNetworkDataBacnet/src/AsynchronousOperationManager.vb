@@ -36,6 +36,7 @@ Public MustInherit Class AsynchronousOperationManager
 
     Public Sub Start()
         If (Not m_Running) Then
+            Me.m_ResetEvent = New AutoResetEvent(False)
             AddHandler Me.m_Server.CommunicationManager.MessageReceived, New BcpCommunicationManager.MessageReceivedEventHandler(AddressOf OnMessageReceived)
             Me.InternalStart()
 
