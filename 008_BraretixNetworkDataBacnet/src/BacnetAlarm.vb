@@ -112,6 +112,7 @@ Public MustInherit Class BacnetAlarm
     ''' </summary>
     Public ReadOnly Property NotificationClass As NotificationClass
         Get
+            If m_NotificationClass = UInt32.MaxValue Then Return Nothing
             Return Me.Device.GetObject(Of NotificationClass)(CInt(m_NotificationClass))
         End Get
     End Property
@@ -340,10 +341,12 @@ Public MustInherit Class BacnetAlarm
 
         ' m_AckedTransitions is only set when AckedTransitions was read, at Basic level or
         ' above.
-        For Each bit In m_AckedTransitions
-            'Update the state not acknowledged to remove the bit
-            stateNotAckBits.Remove(bit)
-        Next
+        If m_AckedTransitions IsNot Nothing Then
+            For Each bit In m_AckedTransitions
+                'Update the state not acknowledged to remove the bit
+                stateNotAckBits.Remove(bit)
+            Next
+        End If
 
         'The bits remaining need to be acknowledge
         For Each bit In stateNotAckBits
