@@ -142,7 +142,7 @@ Public Class BacnetAnalogAlarm
 
             Case PropertyIdentifier.PresentValue
                 ' PresentValue is read at Basic level and above; below that it stays NaN.
-                m_PresentValue = CType(propertyValue, Single)
+                m_PresentValue = CType(If(TypeOf propertyValue Is [Error], Single.NaN, propertyValue), Single)
 
             Case PropertyIdentifier.Units
                 ' If the device returns an error for Units, NoUnits is used, so Units matches
