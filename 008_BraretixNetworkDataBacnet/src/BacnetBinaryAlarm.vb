@@ -101,9 +101,8 @@ Public Class BacnetBinaryAlarm
         Select Case propertyReference.PropertyIdentifier
 
             Case PropertyIdentifier.PresentValue
-                ' Assigned without an error check, unlike the text and alarm value cases
-                ' below.
-                m_PresentValue = propertyValue
+                ' A read error leaves the default value in place.
+                If Not TypeOf propertyValue Is [Error] Then m_PresentValue = propertyValue
 
             Case PropertyIdentifier.ActiveText
                 m_ActiveText = If(TypeOf propertyValue Is [Error], "Active", propertyValue)
