@@ -151,7 +151,7 @@ Public Enum PropertyIdentifier As System.Int32
   <Asn.AsnMapToPrimitive(Asn.AsnPrimitiveType.Real)> HighLimit = 45
   <Asn.AsnMapToPrimitive(Asn.AsnPrimitiveType.CharacterString)> InactiveText = 46
   <Asn.AsnMapToPrimitive(Asn.AsnPrimitiveType.Boolean)> InProcess = 47 ' New in 1.11-Addendum-2013-04a
-  <Asn.AsnMapToPrimitive(Asn.AsnPrimitiveType.Real)> InputReference = 181	' New in 1.14-Addendum-2015-4b
+  <Asn.AsnMapToComplexType(GetType(ObjectPropertyReference))> InputReference = 181	' New in 1.14-Addendum-2015-4b
   <Asn.AsnMapToPrimitive(Asn.AsnPrimitiveType.CharacterString)> InstanceOf = 48
   <Asn.AsnMapToPrimitive(Asn.AsnPrimitiveType.Real)> IntegralConstant = 49
   <Asn.AsnMapToPrimitive(Asn.AsnPrimitiveType.Enumerated)> IntegralConstantUnits = 50
