@@ -155,7 +155,9 @@ Public Class BacnetMultiStateAlarm
         Select Case propertyReference.PropertyIdentifier
 
             Case PropertyIdentifier.PresentValue
-                m_PresentValue = CType(propertyValue, UInt32)
+                If Not TypeOf propertyValue Is [Error] Then
+                    m_PresentValue = CType(propertyValue, UInt32)
+                End If
 
             Case PropertyIdentifier.StateText
                 If Not TypeOf propertyValue Is [Error] Then
