@@ -213,7 +213,7 @@ Public Class BacnetReadPropertyHelper
 			'If the device runs short of buffers, it will reply with an Abort message
 			'In this case, we'll change a little set of parameters to make it less likely to reoccur
 
-			m_MultiplePropertyReadCount = CType(m_MultiplePropertyReadCount / ReadMultipleObjectCountFactor, Integer)
+			m_MultiplePropertyReadCount = CType(Math.Floor(m_MultiplePropertyReadCount / ReadMultipleObjectCountFactor), Integer)
 			' Growth stays off until the next public ReadObjectProperties call.
 			m_AllowIncreaseObjectReadCount = False
 		End Try
