@@ -235,6 +235,8 @@ Public Class GenericBacnetPropertyWithUnits(Of T)
     ''' </summary>
     ''' <param name="units">The base units.</param>
     Public Sub SetBaseUnits(units As Unit) Implements IPropertyWithUnits.SetBaseUnits
+        Dim previousBaseUnits As Unit = Me.BaseUnits
+
         '' Set the base units
         Me.m_BaseUnits = units
 
@@ -250,7 +252,7 @@ Public Class GenericBacnetPropertyWithUnits(Of T)
 
             '' Raise the ValueChanged
             Me.NotifyPropertyValueChanged(Me, New PropertyValueChangedEventArgs(Me, oldValue, Me.Value))
-        ElseIf (Me.m_CurrentUnits IsNot Nothing) AndAlso (Me.BaseUnits IsNot Nothing) AndAlso (units.Group Is Me.m_BaseUnits.Group) Then
+        ElseIf (Me.m_CurrentUnits IsNot Nothing) AndAlso (units IsNot Nothing) AndAlso (previousBaseUnits IsNot Nothing) AndAlso (units.Group Is previousBaseUnits.Group) Then
             '' Trigger the setter to convert to the current display units
             Me.Units = Me.Units
         Else
