@@ -50,19 +50,19 @@ Public Class Program
     ''' service.
     ''' </summary>
     <AsnTagNumber(92), PropertyIdentifier(PropertyIdentifier.ProgramState)> Private m_ProgramState As GenericBacnetProperty(Of ProgramState)
-    <AsnTagNumber(100), PropertyIdentifier(PropertyIdentifier.ProgramChange), ReadOnlyProperty(False)> Private m_ProgramChange As GenericBacnetProperty(Of ProgramRequest)
+    <AsnTagNumber(90), PropertyIdentifier(PropertyIdentifier.ProgramChange), ReadOnlyProperty(False)> Private m_ProgramChange As GenericBacnetProperty(Of ProgramRequest)
     ''' <summary>
     ''' The reason for halt and the description of halt are optional, so a program may report
     ''' neither.
     ''' </summary>
-    <AsnOptional(), AsnTagNumber(29), PropertyIdentifier(PropertyIdentifier.ReasonForHalt)> Private m_ReasonForHalt As GenericBacnetProperty(Of ProgramError)
-    <AsnOptional(), AsnTagNumber(91), PropertyIdentifier(PropertyIdentifier.DescriptionOfHalt)> Private m_DescriptionOfHalt As GenericBacnetProperty(Of String)
-    <AsnOptional(), AsnTagNumber(28), PropertyIdentifier(PropertyIdentifier.ProgramLocation)> Private m_ProgramLocation As GenericBacnetProperty(Of String)
-    <AsnOptional(), AsnTagNumber(48), PropertyIdentifier(PropertyIdentifier.Description), ReadOnlyProperty(False)> Private m_Description As GenericBacnetProperty(Of String)
-    <AsnOptional(), AsnTagNumber(111), PropertyIdentifier(PropertyIdentifier.InstanceOf)> Private m_InstanceOf As GenericBacnetProperty(Of String)
-    <AsnTagNumber(103), PropertyIdentifier(PropertyIdentifier.StatusFlags)> Private m_StatusFlags As GenericBacnetProperty(Of BitString(Of StatusFlags))
-    <AsnOptional(), AsnTagNumber(81), PropertyIdentifier(PropertyIdentifier.Reliability)> Private m_Reliability As GenericBacnetProperty(Of Reliability)
-    <AsnTagNumber(168), PropertyIdentifier(PropertyIdentifier.OutOfService), ReadOnlyProperty(False)> Private m_OutOfService As GenericBacnetProperty(Of Boolean)
+    <AsnOptional(), AsnTagNumber(100), PropertyIdentifier(PropertyIdentifier.ReasonForHalt)> Private m_ReasonForHalt As GenericBacnetProperty(Of ProgramError)
+    <AsnOptional(), AsnTagNumber(29), PropertyIdentifier(PropertyIdentifier.DescriptionOfHalt)> Private m_DescriptionOfHalt As GenericBacnetProperty(Of String)
+    <AsnOptional(), AsnTagNumber(91), PropertyIdentifier(PropertyIdentifier.ProgramLocation)> Private m_ProgramLocation As GenericBacnetProperty(Of String)
+    <AsnOptional(), AsnTagNumber(28), PropertyIdentifier(PropertyIdentifier.Description), ReadOnlyProperty(False)> Private m_Description As GenericBacnetProperty(Of String)
+    <AsnOptional(), AsnTagNumber(48), PropertyIdentifier(PropertyIdentifier.InstanceOf)> Private m_InstanceOf As GenericBacnetProperty(Of String)
+    <AsnTagNumber(111), PropertyIdentifier(PropertyIdentifier.StatusFlags)> Private m_StatusFlags As GenericBacnetProperty(Of BitString(Of StatusFlags))
+    <AsnOptional(), AsnTagNumber(103), PropertyIdentifier(PropertyIdentifier.Reliability)> Private m_Reliability As GenericBacnetProperty(Of Reliability)
+    <AsnTagNumber(81), PropertyIdentifier(PropertyIdentifier.OutOfService), ReadOnlyProperty(False)> Private m_OutOfService As GenericBacnetProperty(Of Boolean)
     ''' <summary>
     ''' The profile name is placed by AsnMemberOrder(13) rather than a tag number, and is read once.
     ''' </summary>
