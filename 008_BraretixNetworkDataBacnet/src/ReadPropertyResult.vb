@@ -16,7 +16,7 @@ Public Class ReadPropertyResult
     ''' AsnMemberOrder(10) places the choice after the tagged members above.
     ''' </summary>
     <AsnMemberOrder(10)> _
-    Private m_ReadResult As New GenericBacnetProperty(Of ReadPropertyResultChoice)(Me, "m_Value")
+    Private m_ReadResult As New GenericBacnetProperty(Of ReadPropertyResultChoice)(Me, "m_ReadResult")
 
     Public Property PropertyIdentifier() As PropertyIdentifier
         Get
