@@ -359,7 +359,7 @@ Public Class Schedule
 		If ScheduleDefault IsNot Nothing Then
 			Return AsnUtils.GetValueAsnPrimitiveType(ScheduleDefault)
 		Else
-			Dim result As AsnPrimitiveType = WeeklySchedule.GetTimeValueType()
+			Dim result As AsnPrimitiveType = If(WeeklySchedule IsNot Nothing, WeeklySchedule.GetTimeValueType(), AsnPrimitiveType.Null)
 
 			' A Null result from the weekly schedule counts as no answer. The result stays
 			' Null when ExceptionSchedule is Nothing or also gives Null.
