@@ -1,6 +1,5 @@
 ''' <summary>
-''' AnyValue below shares 1 with BooleanValue, so the two compare equal and ToString of 1 can return
-''' either name.
+''' AnyValue below takes 10, the any-value choice tag, so it is distinct from BooleanValue.
 ''' </summary>
 Public Enum TrendLogRecordType
 
@@ -15,7 +14,7 @@ Public Enum TrendLogRecordType
     Failure = 8
     TimeChanged = 9
 
-    AnyValue = 1
+    AnyValue = 10
 
 End Enum
 
