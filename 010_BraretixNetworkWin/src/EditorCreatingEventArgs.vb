@@ -17,9 +17,9 @@ Public Class EditorCreatingEventArgs
 			Return m_Editor
 		End Get
 		Set(ByVal value As PropertyEditor)
-			' The previous editor is disposed, even when the same instance is assigned again;
+			' The previous editor is disposed when a different instance is assigned;
 			' listeners must not keep using it.
-			If Me.m_Editor IsNot Nothing Then m_Editor.Dispose()
+			If Me.m_Editor IsNot Nothing AndAlso Me.m_Editor IsNot value Then m_Editor.Dispose()
 			m_Editor = value
 		End Set
 	End Property
