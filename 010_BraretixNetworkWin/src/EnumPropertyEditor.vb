@@ -789,30 +789,32 @@ Public Class EnumPropertyEditor
     End Sub
 
     Private Sub AssignMultipleSectionEditorHeight()
-        If Me.m_FlowLayout.Controls.Count = 0 Then Exit Sub
+        Try
+            If Me.m_FlowLayout Is Nothing OrElse Me.m_FlowLayout.Controls.Count = 0 Then Exit Sub
 
-        Dim firstControl As Control = Me.m_FlowLayout.Controls(0)
-        Dim lastControl As Control = Me.m_FlowLayout.Controls(Me.m_FlowLayout.Controls.Count - 1)
-        ' The panel spans several lines when the last checkbox sits lower than the first. In that
-        ' case 8 extra pixels are added below it.
-        Dim isMultiLine As Boolean = firstControl.Bottom < lastControl.Bottom
+            Dim firstControl As Control = Me.m_FlowLayout.Controls(0)
+            Dim lastControl As Control = Me.m_FlowLayout.Controls(Me.m_FlowLayout.Controls.Count - 1)
+            ' The panel spans several lines when the last checkbox sits lower than the first. In that
+            ' case 8 extra pixels are added below it.
+            Dim isMultiLine As Boolean = firstControl.Bottom < lastControl.Bottom
 
-        If isMultiLine Then
-            'expand for flag child in second line
-            Me.Height = lastControl.Bottom + 8
-        Else
-            Me.Height = lastControl.Bottom
-        End If
+            If isMultiLine Then
+                'expand for flag child in second line
+                Me.Height = lastControl.Bottom + 8
+            Else
+                Me.Height = lastControl.Bottom
+            End If
 
-        Me.m_CurrentLastControlPosition = lastControl.Bottom
+            Me.m_CurrentLastControlPosition = lastControl.Bottom
+        Finally
+            Dim parentForm As Form = Me.FindForm()
 
-        Dim parentForm As Form = Me.FindForm()
+            If (Not parentForm Is Nothing) Then
+                Braretix.Win.Controls.LayoutLogic.ResumeLayout(parentForm, True)
+            End If
 
-        If (Not parentForm Is Nothing) Then
-            Braretix.Win.Controls.LayoutLogic.ResumeLayout(parentForm, True)
-        End If
-
-        Me.m_ResizingHeight = False
+            Me.m_ResizingHeight = False
+        End Try
     End Sub
 
     Private Sub RemoveFromFlowLayoutControl(ByVal control As Control)
