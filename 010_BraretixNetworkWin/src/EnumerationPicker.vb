@@ -150,6 +150,7 @@ Public Class EnumerationPicker
         ' selection.
         cboTypeFile.SelectedIndex = m_TypeFiles.IndexOf(m_SelectedFile)
         LoadEnumerations()
+        lvwEnums.SelectedItems.Clear()
         If m_SelectedEnumeration IsNot Nothing Then
             For Each lviItem As ListViewItem In lvwEnums.Items
                 If DirectCast(lviItem.Tag, EnumerationInfo).EnumIndex = m_SelectedEnumeration.EnumIndex Then
@@ -166,6 +167,7 @@ Public Class EnumerationPicker
         End If
 
         LoadEnumerationMembers()
+        lvwValues.SelectedItems.Clear()
 
         For Each lviValue As ListViewItem In lvwValues.Items
             ' The Tag holds the member's integer key, set in LoadEnumerationMembers.
