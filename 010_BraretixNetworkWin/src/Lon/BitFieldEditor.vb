@@ -248,7 +248,7 @@ Public Class BitFieldEditor
             If (Me.m_LoadedField.OwnerEntity IsNot Nothing) AndAlso (Me.m_LoadedField.OwnerEntity.ReadOnly) Then
                 ' Reset the value
                 Me.LoadValue()
-            Else
+            ElseIf Not (m_ReadOnly AndAlso (sender Is chkValue)) Then
                 ' Update the value for the loaded field
                 m_Locked = True
                 ' m_Locked is held around the write so the field's own ValueChanged, which comes
