@@ -238,10 +238,10 @@ Public Class ChangeType
                     allTypes = theTypeFile.Types(TypeTreeSource.NetworkVariable).GetTypes(1, MaxLength)
                 Else
                     Dim thatLength As Integer = MaxLength
-                    If Not (CurrentType Is Nothing) AndAlso Not String.IsNullOrEmpty(CurrentType.TypeName) Then
+                    If Not (CurrentType Is Nothing) AndAlso Not String.IsNullOrEmpty(CurrentType.TypeName) AndAlso Not (CurrentType.TypeRootNode Is Nothing) Then
                         ' Filtered, the list shows only the exact length of the current type; for
                         ' example, a 2-byte current type yields only 2-byte types. MaxLength is
-                        ' used when there is no named current type.
+                        ' used when there is no named current type or it has no root node.
                         thatLength = CurrentType.TypeRootNode.NodeInfo.Size
                     End If
 
