@@ -192,7 +192,11 @@ Public Class FormatSelector
             Me.EnsureVisible()
             ' When the index changes, cboDisplayMode_SelectedIndexChanged fills the list from the
             ' file chosen during loading.
-            Me.cboDisplayMode.SelectedIndex = m_DisplayMode - 1
+            If Me.cboDisplayMode.SelectedIndex = m_DisplayMode - 1 Then
+                Me.FillFormats(m_SelectedFormatFile)
+            Else
+                Me.cboDisplayMode.SelectedIndex = m_DisplayMode - 1
+            End If
 
         Catch ex As Exception
             MessageBox.Show(ex.Message, ApplicationInformation.ApplicationName, MessageBoxButtons.OK, MessageBoxIcon.Error)
@@ -330,7 +334,9 @@ Public Class FormatSelector
                 With lvwFormats
                     .BeginUpdate()
                     Try
+                        Dim previousFormat As TypeFormatInfo = m_CurrentFormat
                         .Items.Clear()
+                        m_CurrentFormat = previousFormat
                         Me.FillFormats(formatFile, GetFormatsOfFile(formatFile))
                     Finally
                         ' EndUpdate runs even when reading the formats throws, so the list is
