@@ -505,13 +505,17 @@ Partial Public Class LonExplorer
         Dim childNode As TreeNode
         Dim hasChildNodes As Boolean
 
-        ' Open parent node if it is a network
-        If TypeOf parentNode.Tag Is LonNetwork Then
+        ' Open the network of the parent node, or of the collection's parent node
+        Dim networkNode As TreeNode = parentNode
+        If TypeOf parentNode.Tag Is NetworkObjectCollection AndAlso parentNode.Parent IsNot Nothing Then
+            networkNode = parentNode.Parent
+        End If
+        If TypeOf networkNode.Tag Is LonNetwork Then
             Try
                 ' On failure nothing is added, yet BeforeExpand still marks the node "Loaded".
                 ' Expanding it again will not retry until the name is cleared by closing the
                 ' network.
-                CType(parentNode.Tag, LonNetwork).Open()
+                CType(networkNode.Tag, LonNetwork).Open()
             Catch err As Exception
                 ErrorManager.LogError(err)
                 Exit Sub
