@@ -28,13 +28,13 @@ Partial Public Class MultipleValueEditor
 #Region "Private Members"
 
     Private m_ObjectToBind As Object
-    Private m_InheritObject As Boolean
+    Private m_InheritObject As Boolean = True
     Private m_LoadedField As Braretix.Network.Data.Lon.Drf.TreeNodeBase
     Private m_Loading As Boolean
     Private m_ObjectQuery As String
     Private m_Locked As Boolean
 
-    Private m_Editors As List(Of EditorInfo)
+    Private m_Editors As List(Of EditorInfo) = New List(Of EditorInfo)
     Private m_PreferredHeight As Integer
 
     Private m_MasterFlowLayoutPanel As FlowLayoutPanel
@@ -48,7 +48,7 @@ Partial Public Class MultipleValueEditor
     Private m_AllowComboEditing As Boolean
 
     Private m_ErrorProvider As ErrorProvider
-    Private m_ProgrammerVisible As Boolean
+    Private m_ProgrammerVisible As Boolean = True
 
 #End Region
 
