@@ -302,14 +302,14 @@ Public Class RegistingPlugIn
             Return True
         End If
 
-        ' With an empty list there is nothing to select, so no check is required.
-        If ListViewDevices.Items.Count = 0 OrElse ListViewDatabases.Items.Count = 0 Then
+        ' With both lists empty there is nothing to select, so no check is required.
+        If ListViewDevices.Items.Count = 0 AndAlso ListViewDatabases.Items.Count = 0 Then
             Return True
         End If
 
-        If Not ExistCheckedItem(ListViewDevices.Items) Then
+        If ListViewDevices.Items.Count > 0 AndAlso Not ExistCheckedItem(ListViewDevices.Items) Then
             MessageBox.Show("Please select(check) at least one device to register.", "Register Plug-In", MessageBoxButtons.OK, MessageBoxIcon.Warning)
-        ElseIf Not ExistCheckedItem(ListViewDatabases.Items) Then
+        ElseIf ListViewDatabases.Items.Count > 0 AndAlso Not ExistCheckedItem(ListViewDatabases.Items) Then
             MessageBox.Show("Please select(check) at least one database to register.", "Register Plug-In", MessageBoxButtons.OK, MessageBoxIcon.Warning)
         Else
             Return True
@@ -448,8 +448,9 @@ Public Class RegistingPlugIn
             PostExecute()
         Catch ex As Exception
             ' On failure PostExecute is skipped: the dialog stays open, DialogResult is not set
-            ' and Executing stays True.
+            ' and Executing is cleared so Cancel can close it.
             ErrorManager.LogError(ex)
+            Executing = False
         Finally
             Cursor = Cursors.Default
         End Try
