@@ -12,34 +12,34 @@ Public Class ValueEditor
 #Region "Private declarations"
 
     Private m_ObjectToBind As Object
-    Private m_InheritObject As Boolean
-    Private m_FieldNameVisible As Boolean
-    Private m_UnitsVisible As Boolean
+    Private m_InheritObject As Boolean = True
+    Private m_FieldNameVisible As Boolean = True
+    Private m_UnitsVisible As Boolean = True
     Private m_CustomUnits As String
-    Private m_RangeVisible As Boolean
+    Private m_RangeVisible As Boolean = True
     Private m_LoadedField As Drf.TreeNodeBase
     Private m_Loading As Boolean
     Private m_FirstLoad As Boolean
     Private m_ObjectQuery As String
     Private m_NumericFormat As String
-    Private m_NumericScaling As Double
+    Private m_NumericScaling As Double = 1.0R
     Private m_NumericOffset As Double
-    Private m_MinimumValue As Double
-    Private m_MaximumValue As Double
+    Private m_MinimumValue As Double = Integer.MinValue
+    Private m_MaximumValue As Double = Integer.MaxValue
     Private m_CustomEnumItems As ValueEditorList
     Private m_CustomEnumEnabled As Boolean
     Private m_Locked As Boolean
     Private m_EditorSize As Size
-    Private m_EditorLeft As Integer
-    Private m_FieldName As String
-    Private m_MaxLength As Integer
+    Private m_EditorLeft As Integer = 71
+    Private m_FieldName As String = "FieldName:"
+    Private m_MaxLength As Integer = 32767
     Private m_ReadOnly As Boolean
     Private m_IsInError As Boolean
     Private m_CharacterCasing As Windows.Forms.CharacterCasing
     Private m_CustomError As String
     Private m_AllowComboEditing As Boolean
-    Private m_ErrorProvider As Windows.Forms.ErrorProvider
-    Private m_ProgrammerVisible As Boolean
+    Private m_ErrorProvider As New Windows.Forms.ErrorProvider()
+    Private m_ProgrammerVisible As Boolean = True
 
 #End Region
 
@@ -576,6 +576,9 @@ Public Class ValueEditor
             m_FirstLoad = False
         End If
 
+        ' Make sure the editor matching the field type exists before the value is loaded into it.
+        PositionControls()
+
         ' CustomEnumItems creates its list on first read. Once that property has been read,
         ' CustomEnumEnabled alone decides between the custom list and the field's own type.
         Dim useCustomList As Boolean = m_CustomEnumEnabled And Not m_CustomEnumItems Is Nothing
@@ -625,8 +628,8 @@ Public Class ValueEditor
                 txtValue.Text = m_LoadedField.Value
             End If
 
-            ' ErrorProvider must be assigned before a field is loaded or an editor is created. It
-            ' is used here and in CreateComboBox and CreateTextBox without a null check.
+            ' The editor's own ErrorProvider is used until a parent assigns one. It is used here
+            ' and in CreateComboBox and CreateTextBox without a null check.
             m_ErrorProvider.SetError(txtValue, String.Empty)
             m_IsInError = False
         Catch ex As Exception
@@ -894,7 +897,12 @@ Public Class ValueEditor
         ' In read-only mode a user selection is undone by reloading the field's value.
         If m_ReadOnly Then
             ' Restore value
-            LoadComboBoxValue()
+            m_Loading = True
+            Try
+                LoadComboBoxValue()
+            Finally
+                m_Loading = False
+            End Try
         Else
             Try
                 Dim enumm As Drf.EnumTreeNode = TryCast(m_LoadedField, Drf.EnumTreeNode)
@@ -1222,10 +1230,10 @@ Public Class ValueEditor
     ''' still has focus.
     ''' </summary>
     Private Sub lblRange_MouseLeave(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles lblRange.MouseLeave, txtValue.LostFocus
-        ' si la propriété range est à true et que le textbox est existant et n'a pas le focus, sera mis la couleur existante
+        ' si la propriété range est à true et que le textbox est absent ou n'a pas le focus, sera mis la couleur existante
         If m_RangeVisible AndAlso
-            Not txtValue Is Nothing AndAlso
-           Not txtValue.Focused Then
+            (txtValue Is Nothing OrElse
+           Not txtValue.Focused) Then
 
             lblRange.ForeColor = SystemColors.ControlDark
         End If
