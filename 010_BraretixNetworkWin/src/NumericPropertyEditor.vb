@@ -349,21 +349,21 @@ Public Class NumericPropertyEditor
             ' Bounds at the Single limits mean "unbounded". They are not converted, so they keep
             ' showing as infinity.
             If (RangeAttribute.MinimumValue > Single.MinValue) Then
-                Me.m_CurrentMinimumValue = CType(BoundProperty, IPropertyWithUnits).Units.ConvertValue(RangeAttribute.MinimumValue, CType(cbUnits.SelectedItem, Unit))
+                Me.m_CurrentMinimumValue = If(CType(BoundProperty, IPropertyWithUnits).BaseUnits, CType(BoundProperty, IPropertyWithUnits).Units).ConvertValue(RangeAttribute.MinimumValue, CType(cbUnits.SelectedItem, Unit))
             End If
             If (RangeAttribute.MaximumValue < Single.MaxValue) Then
-                Me.m_CurrentMaximumValue = CType(BoundProperty, IPropertyWithUnits).Units.ConvertValue(RangeAttribute.MaximumValue, CType(cbUnits.SelectedItem, Unit))
+                Me.m_CurrentMaximumValue = If(CType(BoundProperty, IPropertyWithUnits).BaseUnits, CType(BoundProperty, IPropertyWithUnits).Units).ConvertValue(RangeAttribute.MaximumValue, CType(cbUnits.SelectedItem, Unit))
             End If
         Else
             If (MinimumValue > Single.MinValue) Then
-                Me.m_CurrentMinimumValue = CType(BoundProperty, IPropertyWithUnits).Units.ConvertValue(MinimumValue, CType(cbUnits.SelectedItem, Unit))
+                Me.m_CurrentMinimumValue = If(CType(BoundProperty, IPropertyWithUnits).BaseUnits, CType(BoundProperty, IPropertyWithUnits).Units).ConvertValue(MinimumValue, CType(cbUnits.SelectedItem, Unit))
             End If
             If (MaximumValue < Single.MaxValue) Then
-                Me.m_CurrentMaximumValue = CType(BoundProperty, IPropertyWithUnits).Units.ConvertValue(MaximumValue, CType(cbUnits.SelectedItem, Unit))
+                Me.m_CurrentMaximumValue = If(CType(BoundProperty, IPropertyWithUnits).BaseUnits, CType(BoundProperty, IPropertyWithUnits).Units).ConvertValue(MaximumValue, CType(cbUnits.SelectedItem, Unit))
             End If
         End If
-        ' The units are assigned only after the range has been converted, because the conversion
-        ' is called on the Units object that is still current.
+        ' The units are assigned only after the range has been converted, because without base
+        ' units the conversion is called on the Units object that is still current.
         CType(BoundProperty, IPropertyWithUnits).Units = CType(cbUnits.SelectedItem, Unit)
     End Sub
 
@@ -778,11 +778,20 @@ Public Class NumericPropertyEditor
             Dim numericFormat As NumericRepresentationAttribute = Nothing
             If Me.BoundProperty IsNot Nothing Then numericFormat = Me.BoundProperty.GetAttribute(Of NumericRepresentationAttribute)()
             If (numericFormat IsNot Nothing) AndAlso numericFormat.Representation <> NumericRepresentation.Decimal Then
-                If numericFormat.Representation = NumericRepresentation.Binary Then
+                If (min <= Single.MinValue) Then
+                    minString = CultureInfo.CurrentCulture.NumberFormat.NegativeInfinitySymbol
+                    minInfinity = True
+                ElseIf numericFormat.Representation = NumericRepresentation.Binary Then
                     minString = Convert.ToString(CLng(min), 2)
-                    maxString = Convert.ToString(CLng(max), 2)
                 Else
                     minString = Convert.ToString(CLng(min), 16).ToUpper()
+                End If
+                If (max >= Single.MaxValue) Then
+                    maxString = CultureInfo.CurrentCulture.NumberFormat.PositiveInfinitySymbol
+                    maxInfinity = True
+                ElseIf numericFormat.Representation = NumericRepresentation.Binary Then
+                    maxString = Convert.ToString(CLng(max), 2)
+                Else
                     maxString = Convert.ToString(CLng(max), 16).ToUpper()
                 End If
             Else
@@ -829,7 +838,7 @@ Public Class NumericPropertyEditor
                 ' A property with frozen units always gets the read-only label, even when
                 ' UnitsChangeable is true.
                 Dim freezeUnits As Boolean = If(TypeOf BoundProperty Is IPropertyWithUnits, CType(BoundProperty, IPropertyWithUnits).FreezeUnits, False)
-                If (Me.m_UnitsChangeable AndAlso Not freezeUnits) Then
+                If (Me.m_UnitsChangeable AndAlso Not freezeUnits AndAlso TypeOf BoundProperty Is IPropertyWithUnits AndAlso CType(BoundProperty, IPropertyWithUnits).Units IsNot Nothing) Then
                     Me.DisposeUnitsLabel()
                     Me.CreateUnitsComboBox()
                     Me.LoadUnits()
