@@ -105,6 +105,7 @@ Public Class ObjectPropertyContainerDataGridView(Of T As IObjectPropertyContaine
 
         InitializeColumns()
         InitializeRows(elements)
+        RefreshNoDataIndicatorVisibility()
 
         m_Elements = elements
         Controls.Add(m_NoDataIndicator)
@@ -272,7 +273,6 @@ Public Class ObjectPropertyContainerDataGridView(Of T As IObjectPropertyContaine
     Private Function CreateRow(ByVal element As T) As DataGridViewRow
       Dim row = New DataGridViewRow()
       row.Tag = element
-      row.Visible = Not IsRowFiltered(row)
       Try
          ' Define reportable objects' properties as cell values for every row
          Dim cells = element.Properties.Where(Function(anyProp) IsPropertyReportable(anyProp)).Select(Function(reportableProp) reportableProp.Value).ToArray()
@@ -281,6 +281,7 @@ Public Class ObjectPropertyContainerDataGridView(Of T As IObjectPropertyContaine
          ' If reading the properties fails, the row gets a single cell holding the error text.
          row.CreateCells(Me, String.Format("Error getting '{0}' properties:{1}", element.Name, ex.Message))
       End Try
+      row.Visible = Not IsRowFiltered(row)
 
       Return row
     End Function
@@ -355,6 +356,7 @@ Public Class ObjectPropertyContainerDataGridView(Of T As IObjectPropertyContaine
             RestoreAutosizeColumnsMode()
             ResumeLayout()
             LayoutLogic.ResumeLayout(Me)
+            RefreshNoDataIndicatorVisibility()
         End Try
     End Sub
 
