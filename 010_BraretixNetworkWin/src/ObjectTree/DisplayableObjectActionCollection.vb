@@ -91,6 +91,14 @@ Namespace ObjectTree
         Select Case index
           Case Me.Count
             CheckMaxCountUsage()
+            If Me.Count > 0 Then
+              Me.Sort(AddressOf OnSortActionsByWeight)
+              ' After removals the count-based weight can reach the lowest existing weight, so
+              ' the weights are spread out again first.
+              If Me(Me.Count - 1).Weight <= (MaxCount - Me.Count) * DeltaWeight Then
+                ReassignWeight()
+              End If
+            End If
             ' With MaxCount 100, the first append gets 102400 and the next gets 101376. Each
             ' append is lower, so it lands last.
             value.Weight = (MaxCount - Me.Count) * DeltaWeight
