@@ -50,6 +50,11 @@ Namespace ObjectTree
             ' Removes the event handlers from the edited container and disposes the control, so a
             ' disposed instance no longer reacts to property changes.
             EndSelection()
+
+            If m_WarningProvider IsNot Nothing Then
+                m_WarningProvider.Dispose()
+                m_WarningProvider = Nothing
+            End If
         End Sub
 
         Public Overrides Function GetDisplayControl() As System.Windows.Forms.Control
