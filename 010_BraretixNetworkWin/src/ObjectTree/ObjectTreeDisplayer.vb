@@ -578,7 +578,7 @@ Public Class ObjectTreeDisplayer
         Try
             If Not (m_CurrentMultipleSelection Is Nothing) Then
                 action.InvokeAction(m_CurrentMultipleSelection)
-            Else
+            ElseIf utvObjects.SelectedNodes.Count > 0 Then
                 ' At least one node must be selected when an action runs on a single object.
                 action.InvokeAction(DirectCast(utvObjects.SelectedNodes(0).Tag, IDisplayableObject))
             End If
@@ -659,7 +659,7 @@ Public Class ObjectTreeDisplayer
         End If
 
         ' Create the tool.
-        Dim actionKey As String = "Action#" & utmMain.Tools.Count
+        Dim actionKey As String = "Action#" & System.Guid.NewGuid().ToString()
         Dim tool As Object
         If Not action.HasSubActions Then
             tool = New ButtonTool(actionKey)
@@ -798,6 +798,7 @@ Public Class ObjectTreeDisplayer
                 Exit While
             End If
             m_NavigationHistory.RemoveAt(m_CurrentNavigationHistoryIndex)
+            m_CurrentNavigationHistoryIndex -= 1
         End While
 
         ' Adjust buttons.
@@ -1007,7 +1008,11 @@ Public Class ObjectTreeDisplayer
                 nodeToTest.Expanded = nodeToTest.Visible AndAlso (Not (String.IsNullOrEmpty(filter)))
 
                 ' If the node itself matches the search, show it.
-                nodeToTest.Visible = (nodeToTest.Visible OrElse nodeToTest.Text.ToLower Like ("*" & filter & "*").ToLower)
+                Try
+                    nodeToTest.Visible = (nodeToTest.Visible OrElse nodeToTest.Text.ToLower Like ("*" & filter & "*").ToLower)
+                Catch
+                    nodeToTest.Visible = True
+                End Try
             Else
                 ' Try for matching.
                 Try
@@ -1017,6 +1022,7 @@ Public Class ObjectTreeDisplayer
                     matches = nodeToTest.Text.ToLower Like ("*" & filter & "*").ToLower
                 Catch
                     ' Let all here.
+                    matches = True
                 End Try
 
 
@@ -1213,6 +1219,9 @@ Public Class ObjectTreeDisplayer
         Next
 
         ' Remove the node.
+        For Each child As UltraTreeNode In node.Nodes
+            RemoveObjectNodesFromCache(child)
+        Next
         node.Remove()
 
         m_ObjectNodes.Remove(DirectCast(node.Tag, IDisplayableObject))
@@ -1491,6 +1500,13 @@ Public Class ObjectTreeDisplayer
         Return node
     End Function
 
+    Private Sub RemoveObjectNodesFromCache(ByVal node As UltraTreeNode)
+        For Each child As UltraTreeNode In node.Nodes
+            RemoveObjectNodesFromCache(child)
+        Next
+        m_ObjectNodes.Remove(DirectCast(node.Tag, IDisplayableObject))
+    End Sub
+
     Private Sub RefreshNode(ByVal node As UltraTreeNode, ByVal recursive As Boolean)
 
         ' The flag makes utvObjects_PropertyChanged ignore the text changes made here, so
@@ -1534,6 +1550,7 @@ Public Class ObjectTreeDisplayer
             For Each child As UltraTreeNode In node.Nodes
                 RefreshNode(child, True)
             Next
+            m_ModifyingNodeText = False
         Else
             m_ModifyingNodeText = False
         End If
