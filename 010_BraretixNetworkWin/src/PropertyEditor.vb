@@ -161,7 +161,9 @@ Public MustInherit Class PropertyEditor
             ' from the old property to the new one.
             BindToProperty(value)
             m_BoundProperty = value
-            LoadPropertyValue(True)
+            If value IsNot Nothing Then
+                LoadPropertyValue(True)
+            End If
         End Set
     End Property
 
@@ -624,7 +626,7 @@ Public MustInherit Class PropertyEditor
         ' An explicit PropertyName is shown as given. A DisplayName gets a trailing colon.
         If Not String.IsNullOrEmpty(m_PropertyName) Then
             Me.lblPropertyName.Text = m_PropertyName
-        ElseIf Not String.IsNullOrEmpty(prop.DisplayName) Then
+        ElseIf prop IsNot Nothing AndAlso Not String.IsNullOrEmpty(prop.DisplayName) Then
             Me.lblPropertyName.Text = prop.DisplayName & ":"
         Else
             Me.lblPropertyName.Text = ""
@@ -747,7 +749,7 @@ Public MustInherit Class PropertyEditor
                 Me.ProgrammerVisible = True
                 Me.Enabled = False
             ElseIf Not IgnoreOperationalState AndAlso attr.OperationState = Braretix.Shared.Properties.PropertyOperationState.ReadWrite Then
-                Me.ProgrammerVisible = False
+                Me.ProgrammerVisible = True
                 Me.Enabled = True
             ElseIf attr.OperationState = Braretix.Shared.Properties.PropertyOperationState.Hidden Then
                 Me.ProgrammerVisible = False
