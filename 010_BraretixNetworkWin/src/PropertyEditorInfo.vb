@@ -95,13 +95,13 @@ Public Class SimplePropertyEditorInfo
         End Set
     End Property
     Public Overrides Sub ChangeEditorDisplayMode(mode As PropertyEditorDisplayMode)
-        PropertyEditor.DisplayMode = mode
+        If PropertyEditor IsNot Nothing Then PropertyEditor.DisplayMode = mode
     End Sub
     Public Overloads Overrides Sub Dispose()
-        PropertyEditor.Dispose()
+        If PropertyEditor IsNot Nothing Then PropertyEditor.Dispose()
     End Sub
     Public Overloads Overrides Sub UpdateControlSize()
-        Me.PropertyEditor.Width = ParentControlContainer.Width
+        If PropertyEditor IsNot Nothing Then Me.PropertyEditor.Width = ParentControlContainer.Width
     End Sub
     ''' <summary>
     ''' A creator set on the owner takes precedence. If it is unset or returns Nothing, the
