@@ -42,6 +42,7 @@ Namespace UIGeneration
             ' Nothing tells the caller to leave this group out.
             If args.Cancel Then
                 ' Skip any further generation for this group
+                propertyEditorsContainer.Dispose()
                 Return Nothing
             End If
 
@@ -52,6 +53,9 @@ Namespace UIGeneration
                 ' This is useful when consumers want to completely redesign this group's property editors while reusing the group layout
                 Dim groupArgs = New PropertyGroupGeneratedEventArgs(propGroup, args.ContainerControl, props.ToArray)
                 OnPropertyGroupGenerated(groupArgs)
+                If groupArgs.ContainerControl IsNot propertyEditorsContainer Then
+                    propertyEditorsContainer.Dispose()
+                End If
                 Return groupArgs.ContainerControl
             End If
 
