@@ -71,7 +71,7 @@ Public Class EnumerationPicker
         ' Shows only the file name: "C:\lib\A.dll" gives "A.dll". With no backslash, LastIndexOf
         ' returns -1 and the whole name is kept.
         Me.TextBoxAssembly.Text = name.Substring(name.LastIndexOf("\") + 1)
-        ' LoadFrom throws on a missing or non-.NET file, and nothing here catches it.
+        ' LoadFrom throws on a missing or non-.NET file, which the Browse click logs.
         Me.LoadAssembly(Assembly.LoadFrom(name))
     End Sub
 
@@ -81,6 +81,7 @@ Public Class EnumerationPicker
         ' Reset Items and Groups
         ListView1.Items.Clear()
         Groups.Clear()
+        Me.ListView1.Groups.Clear()
 
         For Each Type In l_Items.Values
             Dim Group As New UI.ListViewGroup(Groups)
@@ -231,7 +232,11 @@ Public Class EnumerationPicker
         Using dialog As New OpenFileDialog()
             dialog.Filter = "Assembly File|*.dll"
             If dialog.ShowDialog() = DialogResult.OK Then
-                Me.LoadAssemblies(dialog.FileName)
+                Try
+                    Me.LoadAssemblies(dialog.FileName)
+                Catch err As System.Exception
+                    Logger.Error("", err)
+                End Try
             End If
         End Using
     End Sub
