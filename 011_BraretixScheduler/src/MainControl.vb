@@ -336,7 +336,7 @@ Public Class MainControl
         requiredWidth = requiredWidth - UltraListView1.ClientSize.Width
         ' The new width is applied only while it stays above zero; a larger overflow leaves the
         ' widths as they are.
-        If maxWidthColumn.Width - requiredWidth > 0 Then
+        If maxWidthColumn IsNot Nothing AndAlso maxWidthColumn.Width - requiredWidth > 0 Then
             maxWidthColumn.Width = maxWidthColumn.Width - requiredWidth
         End If
     End Sub
