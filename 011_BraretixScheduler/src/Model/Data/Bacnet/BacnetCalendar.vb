@@ -74,11 +74,15 @@ Namespace Model.Data.Bacnet
                 MyBase.WriteData(value, offset)
 
                 ' The name is zero-padded to 32 bytes and cut at 32, so a 40-byte UTF-8 name keeps
-                ' only its first 32 bytes.
+                ' at most its first 32 bytes, ending on a whole character.
                 Dim arraywithnull As Byte() = Array.GetArrayInitializedByValue(Of Byte)(NameLength, 0)
 
                 Dim namebytes As Byte() = Encoding.UTF8.GetBytes(Name)
-                System.Array.Copy(namebytes, 0, arraywithnull, 0, Math.Min(namebytes.Length, NameLength))
+                Dim copylength As Integer = Math.Min(namebytes.Length, NameLength)
+                While copylength > 0 AndAlso copylength < namebytes.Length AndAlso (namebytes(copylength) And &HC0) = &H80
+                    copylength -= 1
+                End While
+                System.Array.Copy(namebytes, 0, arraywithnull, 0, copylength)
 
                 System.Array.Copy(arraywithnull, 0, value, offset + offsetname, arraywithnull.Length)
 
