@@ -72,15 +72,17 @@ Namespace Model.Data.Bacnet
 
         ''' <summary>
         ''' Reads the one byte after a schedule's name on the device, which holds its object type or
-        ''' the hidden marker.
+        ''' the hidden marker. A failed read gives the hidden marker, as an offline device does.
         ''' </summary>
         Public Function GetScheduleVisibleByte(ByVal index As Integer) As Byte
             Dim buffer() As Byte = ReadBinaryArrayFromDevice(SchedulerDimension.GetScheduleVisibleByteOffset(index), 1)
+            If buffer Is Nothing Then Return BacnetSchedule.BacnetObjectTypeHidden
             Return buffer(0)
         End Function
 
         Public Function GetCalendarVisibleByte(ByVal index As Integer) As Byte
             Dim buffer() As Byte = ReadBinaryArrayFromDevice(SchedulerDimension.GetCalendarVisibleByteOffset(index), 1)
+            If buffer Is Nothing Then Return &HFF
             Return buffer(0)
         End Function
 
