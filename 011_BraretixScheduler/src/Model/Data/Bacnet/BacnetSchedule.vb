@@ -104,8 +104,13 @@ Namespace Model.Data.Bacnet
                 Dim buffer() As Byte
                 ' Update Name.
                 buffer = Array.GetArrayInitializedByValue(Of Byte)(NameLength, 0)
-                ' Copy the name.
-                System.Array.Copy(System.Text.Encoding.UTF8.GetBytes(Name), 0, buffer, 0, Name.Length)
+                ' Copy the name: at most 32 bytes, ending on a whole character.
+                Dim nameBytes() As Byte = System.Text.Encoding.UTF8.GetBytes(Name)
+                Dim copyLength As Integer = System.Math.Min(nameBytes.Length, NameLength)
+                While copyLength > 0 AndAlso copyLength < nameBytes.Length AndAlso (nameBytes(copyLength) And &HC0) = &H80
+                    copyLength -= 1
+                End While
+                System.Array.Copy(nameBytes, 0, buffer, 0, copyLength)
                 System.Array.Copy(buffer, 0, value, offset + nameOffset, buffer.Length)
 
                 ' Boolean becomes binary, integer and enumerated types become multistate, and
