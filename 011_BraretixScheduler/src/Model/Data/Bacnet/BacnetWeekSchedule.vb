@@ -19,7 +19,7 @@ Namespace Model.Data.Bacnet
         End Sub
 
         Public Sub New(ByVal owner As BacnetSchedule, ByVal value As Network.Data.Bacnet.WeekSchedule)
-            Me.New(owner)
+            MyBase.New(owner)
             Me.Initialization(owner, value)
         End Sub
 
