@@ -144,7 +144,7 @@ Namespace Model.Data
             ' keep whatever the buffer held.
             Select Case Me.DataType
                 Case RecurringType.Date
-                    Me.Date.WriteData(value, offset + DataOffset)
+                    If Me.Date IsNot Nothing Then Me.Date.WriteData(value, offset + DataOffset)
                 Case RecurringType.DateRange
                     Me.DateRange.WriteData(value, offset + DataOffset)
                 Case RecurringType.WeekAndDay
