@@ -50,9 +50,8 @@ Public MustInherit Class CalendarReference
     ''' <value>The length of data array buffer.</value>
     Public ReadOnly Property Length As Integer Implements IBinaryData.Length
         Get
-            ' WriteData fills only the first 4 bytes, so the last 5 bytes of GetBuffer stay at
-            ' 255.
-            Return 9
+            ' WriteData fills all 4 bytes of the buffer.
+            Return BinaryArrayLength
         End Get
     End Property
 
