@@ -215,7 +215,7 @@ Namespace Model.Data
         Public Sub WriteDataToBinaryFile(ByVal filename As String)
             If Not String.IsNullOrEmpty(filename) Then
                 ' Gaps between and after the two blocks stay 255.
-                Dim buffer As Byte() = Braretix.Scheduler.Tool.Array.GetArrayInitializedByValue(Of Byte)(Me.SchedulerDimension.CalendarsFlashOffset + Me.SchedulerDimension.SchedulesLength + Me.SchedulerDimension.CalendarsLength, 255)
+                Dim buffer As Byte() = Braretix.Scheduler.Tool.Array.GetArrayInitializedByValue(Of Byte)(Math.Max(Me.SchedulerDimension.CalendarsFlashOffset + Me.SchedulerDimension.CalendarsLength, Me.SchedulerDimension.SchedulesFlashOffset + Me.SchedulerDimension.SchedulesLength), 255)
                 Me.Calendars.WriteData(buffer, Me.SchedulerDimension.CalendarsFlashOffset)
                 Me.Schedules.WriteData(buffer, Me.SchedulerDimension.SchedulesFlashOffset)
                 SaveBinaryFile(filename, buffer)
@@ -241,15 +241,16 @@ Namespace Model.Data
         ''' </summary>
         Public Function OpenBinaryFile(ByVal filename As String) As Byte()
             Dim info As New FileInfo(filename)
-            Dim stream As FileStream = info.OpenRead()
-            If stream.Length > 0 Then
-                Dim data(CInt(stream.Length - 1)) As Byte
-                stream.Read(data, 0, CInt(stream.Length))
-                stream.Close()
-                Return data
-            Else
-                Return Nothing
-            End If
+            Using stream As FileStream = info.OpenRead()
+                If stream.Length > 0 Then
+                    Dim data(CInt(stream.Length - 1)) As Byte
+                    stream.Read(data, 0, CInt(stream.Length))
+                    stream.Close()
+                    Return data
+                Else
+                    Return Nothing
+                End If
+            End Using
         End Function
 
         Public Sub WriteSchedulesToXmlFile(ByVal filename As String)
@@ -271,8 +272,8 @@ Namespace Model.Data
         Public Sub LoadXml(ByVal xml As String)
             Dim document As New XmlDocument()
             document.LoadXml(xml)
-            Me.Calendars.ReadXml(CType(document.SelectSingleNode("Calendars"), XmlElement))
-            Me.Schedules.ReadXml(CType(document.SelectSingleNode("Scheduler"), XmlElement))
+            Me.Calendars.ReadXml(CType(document.SelectSingleNode("Scheduler/Calendars"), XmlElement))
+            Me.Schedules.ReadXml(CType(document.SelectSingleNode("Scheduler/Schedules"), XmlElement))
         End Sub
 
         Public Function DataToXml() As String
@@ -343,15 +344,16 @@ Namespace Model.Data
                     Throw New Exception(String.Format("The file {0} does not exist", filename))
                 End If
                 Dim info As New FileInfo(filename)
-                Dim stream As FileStream = info.OpenRead()
-                ' An empty file is ignored. Data is read from the schedules flash offset, so the
-                ' file must reach past that offset.
-                If stream.Length > 0 Then
-                    Dim data(CInt(stream.Length - 1)) As Byte
-                    stream.Read(data, 0, CInt(stream.Length))
-                    stream.Close()
-                    LoadSchedules(data, Instance.SchedulerDimension.SchedulesFlashOffset)
-                End If
+                Using stream As FileStream = info.OpenRead()
+                    ' An empty file is ignored. Data is read from the schedules flash offset, so
+                    ' the file must reach past that offset.
+                    If stream.Length > 0 Then
+                        Dim data(CInt(stream.Length - 1)) As Byte
+                        stream.Read(data, 0, CInt(stream.Length))
+                        stream.Close()
+                        LoadSchedules(data, Instance.SchedulerDimension.SchedulesFlashOffset)
+                    End If
+                End Using
             End If
         End Sub
 
@@ -616,7 +618,7 @@ Namespace Model.Data
 
         ''' <summary>
         ''' With calendars loaded, only an existing key counts. With none loaded, any index from 0
-        ''' to MaxNumberOfCalendars inclusive is accepted.
+        ''' to MaxNumberOfCalendars - 1 is accepted.
         ''' </summary>
         Protected Overridable Function CalendarExists(ByVal index As Integer) As Boolean Implements IDataCreator.CalendarExists
             If Me.Calendars IsNot Nothing AndAlso Me.Calendars.Count > 0 Then
@@ -625,7 +627,7 @@ Namespace Model.Data
                         Return True
                     End If
                 Next
-            ElseIf index <= Me.SchedulerDimension.MaxNumberOfCalendars AndAlso index >= 0 Then
+            ElseIf index < Me.SchedulerDimension.MaxNumberOfCalendars AndAlso index >= 0 Then
                 Return True
             End If
             Return False
