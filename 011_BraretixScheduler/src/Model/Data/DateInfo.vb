@@ -475,7 +475,7 @@ Namespace Model.Data
 			ElseIf Year <> Any AndAlso Month <> Any AndAlso Day <> Any AndAlso DayOfWeek <> Any Then
 				' The weekday is checked against the real calendar date only when all four fields
 				' are concrete; any wildcard passes.
-				Return CType(ToSystemDate.DayOfWeek, Integer).Equals(DayOfWeek)
+				Return (CType(ToSystemDate.DayOfWeek, Integer) Mod Sunday).Equals(DayOfWeek Mod Sunday)
 			Else
 				Return True
 			End If
@@ -500,7 +500,7 @@ Namespace Model.Data
 			Dim stMonth As String = If(value.Month = Any, "***", value.Month.ToString("00"))
 			Dim stDay As String = If(value.Day = Any, "***", value.Day.ToString("00"))
 
-			Dim stDayOfWeek As String = If(value.DayOfWeek = CType(Any, System.DayOfWeek), "***", value.DayOfWeek.ToString().Substring(0, 3))
+			Dim stDayOfWeek As String = If(value.DayOfWeek = CType(Any, System.DayOfWeek), "***", CType(CInt(value.DayOfWeek) Mod Sunday, System.DayOfWeek).ToString().Substring(0, 3))
 
 			Return $"{stYear}-{stMonth}-{stDay}-{stDayOfWeek}"
 		End Function
