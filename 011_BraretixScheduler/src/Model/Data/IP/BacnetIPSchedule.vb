@@ -182,7 +182,12 @@ Namespace Model.Data.IP
             ' again with Trim(Chr(0)).
             Dim nameBytes As Byte() = Array.GetArrayInitializedByValue(Of Byte)(NameLength, 0)
 
-            System.Array.Copy(tempNameBytes, 0, nameBytes, 0, Math.Min(tempNameBytes.Length, NameLength))
+            ' The cut ends on a whole character.
+            Dim copyLength As Integer = Math.Min(tempNameBytes.Length, NameLength)
+            While copyLength > 0 AndAlso copyLength < tempNameBytes.Length AndAlso (tempNameBytes(copyLength) And &HC0) = &H80
+                copyLength -= 1
+            End While
+            System.Array.Copy(tempNameBytes, 0, nameBytes, 0, copyLength)
 
             ' Writes the name
             System.Array.Copy(nameBytes, 0, value, offset + localOffset, nameBytes.Length)
@@ -453,8 +458,8 @@ Namespace Model.Data.IP
             If String.IsNullOrEmpty(DefaultValue) Then
                 m_BacnetObject.ScheduleDefault = Nothing
             ElseIf TypeCode = ScheduleType.Boolean Then
-                ' Any positive number stores True, so "1" becomes True and "0" False.
-                m_BacnetObject.ScheduleDefault = CInt(DefaultValue) > 0
+                ' Any nonzero number stores True, so "1" becomes True and "0" False.
+                m_BacnetObject.ScheduleDefault = CInt(DefaultValue) <> 0
             Else
                 m_BacnetObject.ScheduleDefault = DefaultValue
             End If
