@@ -70,11 +70,14 @@ Namespace Model.Data.Lon
         Public Sub New(ByVal value As Network.Data.Bacnet.CalendarEntry)
             If (value.Date IsNot Nothing) Then
                 [Date] = New LonDateInfo(value.Date)
+                DataType = Enums.RecurringType.Date
             ElseIf (value.DateRange IsNot Nothing) Then
                 DateRange = New LonDateRange(value.DateRange.StartDate, value.DateRange.EndDate)
+                DataType = Enums.RecurringType.DateRange
             Else
                 ' BinaryData is read from its start, at offset 0.
                 WeekNDay = New LonWeekAndDayInfo(value.WeekAndDay.BinaryData, 0)
+                DataType = Enums.RecurringType.WeekAndDay
             End If
         End Sub
 
@@ -93,10 +96,9 @@ Namespace Model.Data.Lon
         Public Sub New(ByVal owner As LonSchedule, ByVal value As Network.Data.Bacnet.DailySchedule, ByVal index As DayOfWeek)
             Me.New(owner, index)
 
-            ' The typed loop variable converts each element to LonTimeValue, so an element of
-            ' another type throws InvalidCastException. Each element is copied into a new value
-            ' bound to owner.
-            For Each current As LonTimeValue In value.DaySchedule
+            ' The loop variable takes the element type of the source schedule. Each element is
+            ' copied into a new value bound to owner.
+            For Each current In value.DaySchedule
                 DaySchedule.Add(New LonTimeValue(owner, current))
             Next
         End Sub
