@@ -24,7 +24,7 @@ Namespace Model.Data.Lon
         Public Sub New(ByVal owner As LonSchedule, ByVal time As Date, ByVal value As Object)
             Me.New(owner)
             Me.Value = value
-            Me.Time = New LonTimeInfo(time.Hour, time.Minute, time.Second, time.Millisecond * 10)
+            Me.Time = New LonTimeInfo(time.Hour, time.Minute, time.Second, time.Millisecond \ 10)
             ' The start weekday comes from the date itself.
             Me.StartWeekDay = time.DayOfWeek
         End Sub
