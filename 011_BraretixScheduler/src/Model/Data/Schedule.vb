@@ -298,7 +298,7 @@ Namespace Model.Data
             ' otherwise Boolean or Occupancy is used.
             Select Case Me.TypeCode
                 Case ScheduleType.Boolean
-                    If defaultvalue.GetType().IsEnum AndAlso Tool.[Enum].IsBooleanEnum(defaultvalue.GetType()) Then
+                    If defaultvalue IsNot Nothing AndAlso defaultvalue.GetType().IsEnum AndAlso Tool.[Enum].IsBooleanEnum(defaultvalue.GetType()) Then
                         Me.Type = defaultvalue.GetType()
                     Else
                         Me.Type = Tool.[Enum].Item("Boolean")
@@ -513,12 +513,12 @@ Namespace Model.Data
                             SetItemName(SpecialDayEnt, "Item" & CStr((Me.SpecialDayEvents.Count + 1)))
                             Me.SpecialDayEvents.Add(SpecialDayEnt)
                         End If
-                        ' Each slot is 65 bytes whether or not its event is valid, matching
-                        ' WriteData. The third slot starts at offset + 386 + 130 = offset + 516.
-                        startoffset += 65
                     Catch ex As Exception
                         Me.Logger.Error(String.Format("An error occured while reading special event binary data with loop index {0}", i), ex)
                     End Try
+                    ' Each slot is 65 bytes whether or not its event is valid, matching
+                    ' WriteData. The third slot starts at offset + 386 + 130 = offset + 516.
+                    startoffset += 65
                 Next
 
                 Dim sortHelper As SpecialEventSortHelper = New SpecialEventSortHelper()
