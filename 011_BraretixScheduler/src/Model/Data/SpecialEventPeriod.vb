@@ -189,6 +189,7 @@ Namespace Model.Data
             If m_Index = CalendarEntryType Then
                 CalendarEntry = DataManager.Instance.GetObjectInstance(Of CalendarEntry)(StaticMonthMenu.Any, StaticWeekMenu.Any, StaticWeekDayMenu.Any)
                 CalendarEntry.ReadXml(CType(root.SelectSingleNode("CalendarEntry"), XmlElement))
+                CalendarReference = Nothing
             Else
                 element = CType(root.SelectSingleNode("CalendarReference"), XmlElement)
                 CalendarReference = DataManager.Instance.GetObjectInstance(Of CalendarReference)(System.Convert.ToUInt32(Text.ReadXmlAttribute(element, "Value")), Text.ReadXmlAttribute(element, "Name"))
