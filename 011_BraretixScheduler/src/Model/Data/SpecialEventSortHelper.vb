@@ -35,7 +35,6 @@ Public Class SpecialEventSortHelper
         specialEventList.Clear()
 
         For Each item As SortItem In sortItemList
-            item.SpecialEvent.EventPriority = 16
             specialEventList.Add(item.SpecialEvent)
         Next
 
