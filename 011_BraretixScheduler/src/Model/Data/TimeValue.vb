@@ -270,7 +270,7 @@ Namespace Model.Data
 
 
         Public Overrides Function ToString() As String
-            Return String.Format("{0}: [{1}] - Value:{2}", TypeName(Me), Time.ToString(), Value.ToString())
+            Return String.Format("{0}: [{1}] - Value:{2}", TypeName(Me), Time.ToString(), Value)
         End Function
 
         Public Sub ConvertValue(manager As ScheduleManager)
