@@ -150,13 +150,17 @@ Namespace PlatForms.Bacnet
         End Function
 
         Public Function GetScheduleVisibleByte(index As Integer) As Byte
-            ' A failed read yields Nothing, so indexing it throws here instead of returning a
-            ' default byte.
-            Return ReadBinaryArrayFromDevice(SchedulerDimension.GetScheduleVisibleByteOffset(index), 1)(0)
+            ' A failed read yields Nothing, and then the hidden marker is returned, as for an
+            ' offline device.
+            Dim data As Byte() = ReadBinaryArrayFromDevice(SchedulerDimension.GetScheduleVisibleByteOffset(index), 1)
+            If data Is Nothing Then Return BacnetSchedule.BacnetObjectTypeHidden
+            Return data(0)
         End Function
 
         Public Function GetCalendarVisibleByte(index As Integer) As Byte
-            Return ReadBinaryArrayFromDevice(SchedulerDimension.GetCalendarVisibleByteOffset(index), 1)(0)
+            Dim data As Byte() = ReadBinaryArrayFromDevice(SchedulerDimension.GetCalendarVisibleByteOffset(index), 1)
+            If data Is Nothing Then Return &HFF
+            Return data(0)
         End Function
 
         ''' <inheritdoc/>
