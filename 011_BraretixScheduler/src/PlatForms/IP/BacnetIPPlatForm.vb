@@ -237,6 +237,9 @@ Namespace PlatForms.IP
             Me.IsConnectingWithDevice = True
             Try
                 ReadDevice(True)
+                ' Skipped when the read threw, so the device CRC is kept.
+                Me.GetCrc32()
+                Me.UpdateDeviceCrc32()
 
             Catch ex As Exception
 
@@ -253,11 +256,6 @@ Namespace PlatForms.IP
                 MessageBox.Show(String.Format("Failed to read schedules and calendars from device '{0}'.", Device.Name), ApplicationInformation.ApplicationName, MessageBoxButtons.OK, MessageBoxIcon.Error)
                 Me.Application.Disabled = True
             End If
-
-
-            ' This runs even when the read failed or was abandoned.
-            Me.GetCrc32()
-            Me.UpdateDeviceCrc32()
 
         End Sub
 
@@ -493,6 +491,7 @@ Namespace PlatForms.IP
         End Sub
 
         Protected Overrides Sub SaveScheduleToDevice(ByVal item As Model.Data.Schedule)
+            Me.WriteEnumerations()
             CType(item, BacnetIPSchedule).Save()
             Me.OnPropertyChanged(New PropertyChangedArgs(Me, String.Format("Schedule {0} saved to device", item.Index + 1), "", "ActionProgress"))
         End Sub
@@ -625,7 +624,7 @@ Namespace PlatForms.IP
                         writer.WriteStartElement("Schedule")
                         ' The instance id is written one-based here, and AddEnumerations subtracts
                         ' 1 when reading it back.
-                        Tool.Text.WriteXmlAttribute(writer, "number", bSchedule.BacnetObject.ObjectIdentifier.InstanceId)
+                        Tool.Text.WriteXmlAttribute(writer, "number", bSchedule.Index + 1)
                         Tool.Text.WriteXmlAttribute(writer, "enumeration", sName)
                         writer.WriteEndElement()
 
