@@ -111,6 +111,10 @@ Namespace PlatForms
             Device = value
             ' Set before InitializeDeviceConfig runs, so InitializeData already sees this
             ' instance.
+            If DataManager.Instance IsNot Nothing AndAlso value IsNot DataManager.Instance.Device Then
+                DataManager.Instance.Calendars.Clear()
+                DataManager.Instance.Schedules.Clear()
+            End If
             DataManager.Instance = Me 'pour avoir juste une instance
             ' Follows the culture at construction time; a later culture change does not update it.
             DateFormat = System.Globalization.CultureInfo.CurrentCulture.DateTimeFormat.ShortDatePattern
@@ -191,7 +195,7 @@ Namespace PlatForms
 
         Protected Overridable Function CalendarExists(index As Integer) As Boolean Implements IDataCreator.CalendarExists
             ' Once calendars exist, only their keys count. With none loaded, any index from 0
-            ' through MaxNumberOfCalendars inclusive is accepted.
+            ' through MaxNumberOfCalendars - 1 is accepted.
             If Calendars IsNot Nothing AndAlso Calendars.Count > 0 Then
 
                 For Each _Index In Calendars.Keys
@@ -199,7 +203,7 @@ Namespace PlatForms
                         Return True
                     End If
                 Next
-            ElseIf index <= SchedulerDimension.MaxNumberOfCalendars AndAlso index >= 0 Then
+            ElseIf index < SchedulerDimension.MaxNumberOfCalendars AndAlso index >= 0 Then
                 Return True
             End If
 
