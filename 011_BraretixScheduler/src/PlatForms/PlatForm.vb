@@ -124,9 +124,24 @@ Public MustInherit Class PlatForm
 	Private WithEvents m_StateRefreshTimer As System.Timers.Timer
 
 	''' <summary>
+	''' True while the state refresh is requested; guarded by m_StateRefreshLock
+	''' </summary>
+	Private m_StateRefreshActive As Boolean
+
+	''' <summary>
+	''' Lock used when stopping the state refresh or device time timer or restarting it after a tick
+	''' </summary>
+	Private ReadOnly m_StateRefreshLock As New Object
+
+	''' <summary>
 	''' The timer used to refresh the device time
 	''' </summary>
 	Private WithEvents m_DeviceTimeTimer As System.Timers.Timer
+
+	''' <summary>
+	''' True while the device time refresh is requested; guarded by m_StateRefreshLock
+	''' </summary>
+	Private m_DeviceTimeRefreshActive As Boolean
 
 	''' <summary>
 	''' True if the device is online
@@ -1095,12 +1110,12 @@ Public MustInherit Class PlatForm
             End Select
         Catch ex As Exception
             Logger.Error("An error occurred while writing data to device:", ex)
+            Exit Sub
         Finally
             Me.IsConnectingWithDevice = False
         End Try
-        ' Exit Sub inside the Try leaves the method after the Finally runs, so an offline device
-        ' skips this line. A caught exception does not skip it, and the device CRC is then updated
-        ' even though the write threw.
+        ' Exit Sub inside the Try or the Catch leaves the method after the Finally runs, so an
+        ' offline device or a failed write skips this line and the device CRC is kept.
         Me.UpdateDeviceCrc32()
     End Sub
 
@@ -1233,12 +1248,13 @@ Public MustInherit Class PlatForm
             OnPropertyChanged(New Model.Events.PropertyChangedArgs(Me, $"Calendars and schedules read from device {Me.Device.Name}", "", "ActionProgress"))
         Catch ex As Exception
             Logger.Error("An error occurred while reading data from device:", ex)
+            Exit Sub
         Finally
             Me.IsConnectingWithDevice = False
         End Try
 
         ' GetCrc32 also rebuilds ReferredBy on every calendar after the new data is loaded. Both
-        ' lines run after the Finally, so they also run when the read threw.
+        ' lines run after the Finally, and are skipped when the read threw.
         Me.GetCrc32()
         Me.UpdateDeviceCrc32()
     End Sub
@@ -1965,6 +1981,7 @@ Public MustInherit Class PlatForm
             ' DeviceStateRefreshThrottleInterval affects only the error back-off check.
             Me.m_StateRefreshTimer.Interval = Me.DeviceStateRefreshThrottleInterval / 3
         End If
+        Me.m_StateRefreshActive = True
         Me.m_StateRefreshTimer.Enabled = True
         Me.m_StateRefreshTimer.Start()
     End Sub
@@ -1977,8 +1994,11 @@ Public MustInherit Class PlatForm
         If Me.m_StateRefreshTimer Is Nothing Then
             Exit Sub
         End If
-        Me.m_StateRefreshTimer.Enabled = False
-        Me.m_StateRefreshTimer.Stop()
+        SyncLock Me.m_StateRefreshLock
+            Me.m_StateRefreshActive = False
+            Me.m_StateRefreshTimer.Enabled = False
+            Me.m_StateRefreshTimer.Stop()
+        End SyncLock
     End Sub
 
     Private Sub m_StateRefreshTimer_Elapsed(ByVal sender As Object, ByVal e As System.Timers.ElapsedEventArgs) Handles m_StateRefreshTimer.Elapsed
@@ -1989,7 +2009,7 @@ Public MustInherit Class PlatForm
             If DateTime.Now.Subtract(Me.m_DeviceOnErrorDate).TotalMilliseconds > Me.DeviceStateRefreshThrottleInterval Then
                 ' System.Timers.Timer raises Elapsed on pool threads. Stopping during the device
                 ' query keeps ticks from overlapping, and the Finally restarts the timer on every
-                ' path, including skipped ticks.
+                ' path, including skipped ticks, unless the refresh was stopped meanwhile.
                 Me.m_StateRefreshTimer.Stop()
                 ' Runs on a pool thread, so DeviceConnectionStateChanged handlers that touch
                 ' controls must marshal to the UI thread.
@@ -2000,7 +2020,11 @@ Public MustInherit Class PlatForm
             Me.DeviceIsConfigOnline = False
             Me.m_DeviceOnErrorDate = DateTime.Now
         Finally
-            Me.m_StateRefreshTimer.Start()
+            SyncLock Me.m_StateRefreshLock
+                If Me.m_StateRefreshActive Then
+                    Me.m_StateRefreshTimer.Start()
+                End If
+            End SyncLock
         End Try
     End Sub
 
@@ -2022,6 +2046,7 @@ Public MustInherit Class PlatForm
             ' The clock is polled every 30000 ms.
             Me.m_DeviceTimeTimer.Interval = 30000
         End If
+        Me.m_DeviceTimeRefreshActive = True
         Me.m_DeviceTimeTimer.Enabled = True
         Me.m_DeviceTimeTimer.Start()
     End Sub
@@ -2031,8 +2056,11 @@ Public MustInherit Class PlatForm
         If Me.m_DeviceTimeTimer Is Nothing Then
             Exit Sub
         End If
-        Me.m_DeviceTimeTimer.Enabled = False
-        Me.m_DeviceTimeTimer.Stop()
+        SyncLock Me.m_StateRefreshLock
+            Me.m_DeviceTimeRefreshActive = False
+            Me.m_DeviceTimeTimer.Enabled = False
+            Me.m_DeviceTimeTimer.Stop()
+        End SyncLock
     End Sub
 
     Private Sub m_DeviceTimeTimer_Elapsed(ByVal sender As Object, ByVal e As System.Timers.ElapsedEventArgs) Handles m_DeviceTimeTimer.Elapsed
@@ -2049,7 +2077,11 @@ Public MustInherit Class PlatForm
             Me.DeviceIsConfigOnline = False
             Me.m_DeviceOnErrorDate = DateTime.Now
         Finally
-            Me.m_DeviceTimeTimer.Start()
+            SyncLock Me.m_StateRefreshLock
+                If Me.m_DeviceTimeRefreshActive Then
+                    Me.m_DeviceTimeTimer.Start()
+                End If
+            End SyncLock
         End Try
     End Sub
 
