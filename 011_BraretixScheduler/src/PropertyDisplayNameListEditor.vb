@@ -50,6 +50,9 @@ Public Class PropertyDisplayNameListEditor
                 Dim typeName As String = context.PropertyDescriptor.Description
 
                 ' get the control
+                If Not Me.m_EditControl Is Nothing Then
+                    Me.m_EditControl.Dispose()
+                End If
                 Me.m_EditControl = DirectCast(Me.GetEditControl(typeName, value), ListBox)
 
                 If Not m_EditControl Is Nothing Then
@@ -79,7 +82,7 @@ Public Class PropertyDisplayNameListEditor
             End If
 
         Catch ex As Exception
-            MessageBox.Show(ex.Message & " context.PropertyDescriptor.Description = " & context.PropertyDescriptor.Description & " and value = " & value.ToString, ApplicationInformation.ApplicationName, MessageBoxButtons.OK, MessageBoxIcon.Error)
+            MessageBox.Show(ex.Message & " context.PropertyDescriptor.Description = " & context.PropertyDescriptor.Description & " and value = " & Convert.ToString(value), ApplicationInformation.ApplicationName, MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
 
         Return value
