@@ -149,9 +149,10 @@ Partial Public Class SchedulerApplication
 
     Private Function GetShortTimePartten() As String
         Dim timeSeparator = Globalization.CultureInfo.CurrentCulture.DateTimeFormat.TimeSeparator
-        ' Drops every lowercase "s", merges the doubled separator this leaves and trims separators
-        ' from both ends. For example "HH:mm:ss" becomes "HH:mm:" and then "HH:mm".
-        Return Globalization.CultureInfo.CurrentCulture.DateTimeFormat.LongTimePattern.Replace("s", "").Replace(timeSeparator + timeSeparator, timeSeparator).Trim(timeSeparator)
+        ' Drops the seconds together with the separator before them, then any other lowercase "s",
+        ' merges a doubled separator and trims separators from both ends. For example "HH:mm:ss"
+        ' becomes "HH:mm" and "h:mm:ss tt" becomes "h:mm tt".
+        Return Globalization.CultureInfo.CurrentCulture.DateTimeFormat.LongTimePattern.Replace(timeSeparator + "ss", "").Replace(timeSeparator + "s", "").Replace("s", "").Replace(timeSeparator + timeSeparator, timeSeparator).Trim(timeSeparator)
     End Function
     Private Sub UpdateStatusBarPanelWith(ByVal text As String, ByVal key As String, ByVal maxSize As Integer)
         StatusBar.Panels(key).Text = text
