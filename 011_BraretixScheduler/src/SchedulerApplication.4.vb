@@ -113,7 +113,7 @@ Partial Public Class SchedulerApplication
          For count As Integer = manager.EventAgent.CalendarInfo.Appointments.Count - 1 To 0 Step -1
             Dim App As Infragistics.Win.UltraWinSchedule.Appointment = manager.EventAgent.CalendarInfo.Appointments(count)
             If String.IsNullOrEmpty(App.Subject) Then
-               ScheduleManager.WeekViewManager.EventAgent.CalendarInfo.Appointments.Remove(App)
+               manager.EventAgent.CalendarInfo.Appointments.Remove(App)
             End If
          Next
          ' Clearing the selection leaves no appointment selected once the type changes.
