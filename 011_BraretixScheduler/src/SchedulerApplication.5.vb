@@ -349,6 +349,8 @@ Partial Public Class SchedulerApplication
                 Case (Device.GetService(Of ILonService)() IsNot Nothing)
                     PlatForm = New LonPlatForm(Me)
                 Case Else
+                    UpdateServerLevelControls(False)
+                    Return
             End Select
             UpdateServerLevelControls(True)
 
