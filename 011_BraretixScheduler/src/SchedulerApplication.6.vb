@@ -361,7 +361,7 @@ Partial Public Class SchedulerApplication
 
         ' The remove-from-device tools are touched only when offline mode is supported.
         ' Otherwise they keep their previous state.
-        If Me.PlatForm.IsOfflineSupported Then
+        If Me.PlatForm IsNot Nothing AndAlso Me.PlatForm.IsOfflineSupported Then
             Me.ToolBarsManager.Tools(RemoveMenu.RemoveCurrentItemFromDevice.ToString).SharedProps.Enabled = isDeviceAttached
             Me.ToolBarsManager.Tools(RemoveMenu.RemoveAllDataFromDevice.ToString).SharedProps.Enabled = isDeviceAttached
         End If
