@@ -300,12 +300,12 @@ Partial Public Class SchedulerApplication
     End Sub
 
     ''' <summary>
-    ''' ClearInfo resets the count, so the message is cleared on the fifth tick. Elapsed runs on
+    ''' ClearInfo resets the count, so the message is cleared on the tick count it was given. Elapsed runs on
     ''' a thread-pool thread unless SynchronizingObject is set.
     ''' </summary>
     Private Sub InfoClearTimer_Elapsed(ByVal sender As Object, ByVal e As System.Timers.ElapsedEventArgs) Handles InfoClearTimer.Elapsed
-        InfoClearTimerCount = (InfoClearTimerCount + 1) Mod 5
-        If InfoClearTimerCount = 0 Then
+        InfoClearTimerCount = InfoClearTimerCount + 1
+        If InfoClearTimerCount >= InfoClearTimerCountMax Then
             InfoClearTimer.Enabled = False
             ShowMessage(String.Empty, True)
         End If
