@@ -187,7 +187,7 @@ Public Class SchedulerApplicationRuntimeManager
 
 	Private Sub RefreshSandboxRuntimeXmlCatalog()
 		Try
-			Dim builderProcess As New Process()
+			Using builderProcess As New Process()
 			builderProcess.StartInfo = New ProcessStartInfo()
 			builderProcess.StartInfo.FileName = Path.Combine(Application.StartupPath, "Braretix.Gpl.XmlDrfBuilder.exe")
 			builderProcess.StartInfo.Arguments = BuildXmlDrfBuilderArguments()
@@ -203,6 +203,7 @@ Public Class SchedulerApplicationRuntimeManager
 			If (builderProcess.ExitCode <> 0) Then
 				Throw New Exception("Execution of Braretix.Gpl.XmlDrfBuilder.exe failed!")
 			End If
+			End Using
 
 		Catch ex As Exception
 			' Errors, including a missing builder executable, are logged and not rethrown, so
