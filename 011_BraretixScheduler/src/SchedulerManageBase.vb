@@ -133,6 +133,8 @@ Public Class SchedulerManageBase
 		SchedulerApplicationRuntimeManager.InitializeDll(itshDataAccessDll)
 
 		Tool.RunTime.Clear()
+		If Application IsNot Nothing Then Application.Dispose()
+		If Form IsNot Nothing Then Form.Dispose()
 		Dim mainForm As New Main()
 		' Names from SetNames are passed here, so SetNames must be called before configuring
 		' for them to take effect.
@@ -333,7 +335,7 @@ Public Class SchedulerManageBase
 
 		' SelectedObject must be set when Closing fires. It is rebuilt from the application's
 		' current object so ResultXml returns the edited XML.
-		Me.SelectedObject = New ListItem(Me.Application.GetSchedulerObject(Me.SelectedObject.Type, Me.SelectedObject.Index), Me.SelectedObject.Name, True)
+		If Me.SelectedObject IsNot Nothing Then Me.SelectedObject = New ListItem(Me.Application.GetSchedulerObject(Me.SelectedObject.Type, Me.SelectedObject.Index), Me.SelectedObject.Name, True)
 	End Sub
 #End Region
 
