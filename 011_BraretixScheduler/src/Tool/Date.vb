@@ -236,7 +236,7 @@ Namespace Tool
 #Region "Specific Days"
 
         Public Shared Function GetLastDayOfWeek(ByVal year As Integer, ByVal month As Integer, ByVal value As DayOfWeek) As Date
-            Dim day As New Date(year, month, Date.DaysInMonth(year, month) - 7)
+            Dim day As New Date(year, month, Date.DaysInMonth(year, month) - 6)
 
             For index As Integer = 0 To 6
                 If day.DayOfWeek.Equals(value) Then
