@@ -45,6 +45,7 @@ Namespace Tool
             Dim val As String = String.Empty
             For Each key As String In Enums.Keys
                 If Enums(key).Name = value.Name Then
+                    Enums.Remove(key)
                     Exit Sub
                 End If
             Next
@@ -183,14 +184,17 @@ Namespace Tool
             Dim result As New Dictionary(Of String, Type)
 
             Try
-                ' Boolean is added first. Executing-assembly enums are keyed by simple name, so
-                ' two public enums with the same name make Add throw. The rest of the loop is then
-                ' skipped and the dictionary is returned as far as it was filled.
+                ' Boolean is added first. Executing-assembly enums are keyed by simple name; when
+                ' two public enums share a name, the first is kept and the other is logged.
                 result.Add(GetType(Boolean).Name, CreateBooleanEnum)
 
                 For Each item As Type In ReflectionTools.GetAssemblyLoadableTypes(Assembly.GetExecutingAssembly)
                     If item.IsEnum AndAlso item.IsPublic Then
-                        result.Add(item.Name, item)
+                        If result.ContainsKey(item.Name) Then
+                            Logger.Warn("Enum name already registered: " & item.FullName)
+                        Else
+                            result.Add(item.Name, item)
+                        End If
                     End If
                 Next
 
@@ -204,7 +208,7 @@ Namespace Tool
 
         Public Shared Function IsContainEnum(value As Reflection.Assembly) As Boolean
             Try
-                For Each item As Type In value.GetTypes
+                For Each item As Type In ReflectionTools.GetAssemblyLoadableTypes(value)
                     If item.IsEnum AndAlso item.IsPublic Then
                         Return True
                     End If
@@ -221,9 +225,11 @@ Namespace Tool
             Dim result As New Dictionary(Of String, Type)
 
             Try
-                For Each item As Type In value.GetTypes
+                For Each item As Type In ReflectionTools.GetAssemblyLoadableTypes(value)
                     If item.IsEnum AndAlso item.IsPublic Then
-                        result.Add(item.Name, item)
+                        ' Keyed by full name, so enums that share a name in different namespaces
+                        ' are all listed.
+                        result.Add(item.FullName, item)
                     End If
                 Next
 
@@ -478,6 +484,7 @@ Namespace Tool
 
             Dim maxIndex As Integer = Integer.MinValue
             Dim minIndex As Integer = Integer.MaxValue
+            Dim nearest As System.Enum = Nothing
 
             For Each type As System.Enum In System.Enum.GetValues(enumtype)
                 Dim nvalue As Integer = Attribute.GetDisplayNameAttribute(type).NumericValue
@@ -485,8 +492,9 @@ Namespace Tool
                     Return type
                 Else
                     If Convert.ToInt32(type) >= 0 Then
-                        maxIndex = Math.Max(maxIndex, Convert.ToInt32(type))
-                        minIndex = Math.Min(minIndex, Convert.ToInt32(type))
+                        maxIndex = Math.Max(maxIndex, nvalue)
+                        minIndex = Math.Min(minIndex, nvalue)
+                        If nearest Is Nothing OrElse Math.Abs(CLng(nvalue) - value) < Math.Abs(CLng(Attribute.GetDisplayNameAttribute(nearest).NumericValue) - value) Then nearest = type
                     End If
                 End If
             Next
@@ -497,7 +505,7 @@ Namespace Tool
                 Case Is > maxIndex
                     Return GetEnumByNumericValue(maxIndex, enumtype)
                 Case Else
-                    Return value
+                    Return nearest
             End Select
         End Function
 
