@@ -18,10 +18,11 @@ Friend NotInheritable Class Registry
             If regsk IsNot Nothing Then
                 ' An existing key without this value yields Nothing, not defaultvalue.
                 result = CType(regsk.GetValue(valuename), String)
-                regsk.Close()
             End If
         Catch ex As Exception
             Logger.Error("", ex)
+        Finally
+            If regsk IsNot Nothing Then regsk.Close()
         End Try
         Return result
     End Function
