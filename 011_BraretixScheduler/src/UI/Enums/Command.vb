@@ -52,6 +52,7 @@ Namespace UI.Enums
             Me.Method = method
             Me.MethodOwner = owner
             Me.Key = key
+            Me.Attribute = att
         End Sub
 
         Public Sub Invoke(ByVal args() As Object)
