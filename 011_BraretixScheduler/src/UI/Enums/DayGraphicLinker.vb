@@ -354,9 +354,9 @@ Public Class DayGraphicLinker
         ' keeps that from re-entering ComboboxDaySelectedIndexChanged.
         Manual = True
         Try
-            Day = CType(IIf(ComboboxDay.SelectedItem IsNot Nothing, CType(ComboboxDay.SelectedItem, EnumEditorItem).Index, StaticDayMenu.Any), StaticDayMenu)
-            Month = CType(IIf(ComboboxMonth.SelectedItem IsNot Nothing, CType(ComboboxMonth.SelectedItem, EnumEditorItem).Index, StaticMonthMenu.Any), StaticMonthMenu)
-            Year = CType(IIf(ComboboxYear.SelectedItem IsNot Nothing, CType(ComboboxYear.SelectedItem, EnumEditorItem).Index, StaticYearMenu.Any), StaticYearMenu)
+            Day = CType(If(ComboboxDay.SelectedItem IsNot Nothing, CType(ComboboxDay.SelectedItem, EnumEditorItem).Index, StaticDayMenu.Any), StaticDayMenu)
+            Month = CType(If(ComboboxMonth.SelectedItem IsNot Nothing, CType(ComboboxMonth.SelectedItem, EnumEditorItem).Index, StaticMonthMenu.Any), StaticMonthMenu)
+            Year = CType(If(ComboboxYear.SelectedItem IsNot Nothing, CType(ComboboxYear.SelectedItem, EnumEditorItem).Index, StaticYearMenu.Any), StaticYearMenu)
             ' if the date time picker should be modified
             Select Case True
                 Case Day.Equals(StaticDayMenu.Any), Month.Equals(StaticMonthMenu.Any), Year.Equals(StaticYearMenu.Any), Day.Equals(StaticDayMenu.LastDay), Day.Equals(StaticDayMenu.OddDays), Day.Equals(StaticDayMenu.EvenDays), Month.Equals(StaticMonthMenu.OddMonths), Month.Equals(StaticMonthMenu.EvenMonths)
