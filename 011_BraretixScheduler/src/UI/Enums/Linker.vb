@@ -152,8 +152,9 @@ Namespace UI.Enums
         End Function
 
         Public Overridable Sub SetControlValue()
-            ' Unlike the write path, this does not check the edited object for Nothing.
+            ' Like the write path, nothing is done when the edited object is Nothing.
             Dim obj As Object = Me.DestinationObjectInfo.GetValue(Me.DestinationOwner, Nothing)
+            If obj Is Nothing Then Return
             Dim propValue As Object = Me.DestinationPropertyInfo.GetValue(obj, Nothing)
             If propValue Is Nothing Then Return
             ' Setting Text raises the change event, which writes the value straight back unless
