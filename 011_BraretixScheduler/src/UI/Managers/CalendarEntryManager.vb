@@ -1208,8 +1208,10 @@ Namespace UI.Managers
 
                 Select Case Tool.[Enum].GetEnumValueByString(Of EditMenu)(e.Command.Item.ToString())
                     Case EditMenu.Copy
-                        My.Computer.Clipboard.Clear()
-                        My.Computer.Clipboard.SetText(Me.TextBoxName.SelectedText)
+                        If Not String.IsNullOrEmpty(Me.TextBoxName.SelectedText) Then
+                            My.Computer.Clipboard.Clear()
+                            My.Computer.Clipboard.SetText(Me.TextBoxName.SelectedText)
+                        End If
 
                     Case EditMenu.Delete
 
