@@ -492,6 +492,10 @@ Namespace UI.Managers
                         listItems.Add(New EnumEditorItem(1, "B", binaryEditor.TextBoxTrueText.Text))
                         Dim newType As Type = Tool.Enum.UpdateEnumeration(binaryEditor.TextBoxTypeName.Text, listItems, Tool.EnumLookupMethod.ByDisplayNameAndMembers)
                         If newType IsNot Nothing Then
+                            If enumType IsNot Nothing Then
+                                Items.Remove(enumType.Name)
+                                ComboBoxEnum.Items.Remove(ComboBoxEnum.SelectedItem)
+                            End If
                             CurrentSystemType = newType
                             Dim item As EnumEditorItem = GetEnumEditorItem(CurrentSystemType, 0)
                             ' "Edited" only when an existing type was passed in. OK_Click relies
@@ -582,7 +586,7 @@ Namespace UI.Managers
                         ComboBoxEnum.Items.Remove(ComboBoxEnum.SelectedItem)
 
                         item.Message = "Edited"
-                        AddNewType(CurrentSystemType, item)
+                        AddNewType(newEnumType, item)
                     End If
                 End If
             End If
