@@ -274,7 +274,15 @@ Namespace UI.Managers
             For Each dateRange As ConnectedDays In value
                 ' A range whose start day is after its end day crossed a month boundary, so it
                 ' covers the start day to 31 and then 1 to the end day.
-                If dateRange.StartDate.Day <= dateRange.EndDate.Day Then
+                ' A range of 28 days or more may run through whole months, so its dates are marked
+                ' one by one.
+                If dateRange.EndDate.Subtract(dateRange.StartDate).Days >= 28 Then
+                    Dim current As Date = dateRange.StartDate
+                    While current <= dateRange.EndDate
+                        tabDays(current.Day - 1) = True
+                        current = current.AddDays(1)
+                    End While
+                ElseIf dateRange.StartDate.Day <= dateRange.EndDate.Day Then
                     For i As Integer = dateRange.StartDate.Day To dateRange.EndDate.Day
                         tabDays(i - 1) = True
                     Next
@@ -618,7 +626,7 @@ Namespace UI.Managers
                 Case Else
                     Dim list1 As Couple(Of Integer, List(Of StaticWeekMenu)) = GetWeeksInMonth(0)
                     Dim list2 As Couple(Of Integer, List(Of StaticWeekMenu)) = GetWeeksInMonth(1)
-                    desc = String.Format("The {0} Week{1} in {2}, {3} Week{4} {5} in {6}", _
+                    desc = String.Format("The {0} Week{1} in {2}, {3} Week{4} in {6}{5}", _
                                          GetOrdinalWeek(list1.ItemB(0)), IIf(list1.ItemB.Count = 1, "", "..."), GetMonthName(list1.ItemA), _
                                          GetOrdinalWeek(list2.ItemB(0)), IIf(list2.ItemB.Count = 1, String.Empty, "..."), IIf(WeeksInMonth.Count = 2, "", "..."), GetMonthName(list2.ItemA))
 
