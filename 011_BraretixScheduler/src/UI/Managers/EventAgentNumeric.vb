@@ -240,8 +240,12 @@ Public Class EventAgentNumeric(Of T As {IComparable, IFormattable, IConvertible,
                 End If
 
             Case KeyType.Delete
-                ' The selection is removed by hand here, then the key is let through.
-                text.SelectedText = String.Empty
+                ' A selection is removed by hand here and the key cancelled; otherwise the key is
+                ' let through.
+                If text.SelectionLength > 0 Then
+                    text.SelectedText = String.Empty
+                    Return True
+                End If
                 GoTo case_Number
             Case KeyType.Number
 case_Number:    Return False
