@@ -196,6 +196,7 @@ Namespace UI.Managers
             RemoveHandler m_CalendarInfo.OwnerDataError, New OwnerDataErrorEventHandler(AddressOf CalendarInfoOwnerDataError)
             RemoveHandler m_CalendarInfo.ProjectDataError, New ProjectDataErrorHandler(AddressOf CalendarInfoProjectDataError)
             RemoveHandler m_CalendarInfo.TaskDataError, New TaskDataErrorHandler(AddressOf CalendarInfoTaskDataError)
+            RemoveHandler m_DayView.BeforeAppointmentEdited, New BeforeAppointmentEditedEventHandler(AddressOf DayViewBeforeAppointmentEdited)
             RemoveHandler m_CalendarInfo.AfterSelectedAppointmentsChange, New EventHandler(AddressOf CalendarInfoAfterSelectedAppointmentsChange)
             RemoveHandler m_CalendarInfo.BeforeSelectedDateRangeChange, New BeforeSelectedDateRangeChangeEventHandler(AddressOf CalendarInfoBeforeSelectedDateRangeChange)
             RemoveHandler m_DayView.AfterTimeSlotSelectionChanged, New AfterTimeSlotSelectionChangedEventHandler(AddressOf DayViewAfterTimeSlotSelectionChanged)
@@ -381,6 +382,7 @@ Namespace UI.Managers
                     Tool.RunTime.Dispose(EditingAppointmentTimer)
                     Tool.RunTime.Dispose(LaunchEditorTimer)
                     Tool.RunTime.Dispose(RemoveAppointmentTimer)
+                    Tool.RunTime.Dispose(AppointmentStatTimer)
                     Tool.RunTime.Dispose(TimerEditorEnterEditMode)
                     Tool.RunTime.Dispose(TimerSeparator)
                 End If
@@ -557,6 +559,7 @@ Namespace UI.Managers
                     DayView.CalendarInfo.SelectedAppointments.Add(CType(Appointment, Infragistics.Win.UltraWinSchedule.Appointment))
                     AppointmentStatTimerOn()
                 Catch ex As Exception
+                    Logger.Error("EscapeEdit", ex)
                 Finally
                     ' Layout is resumed even if the code above fails.
                     Braretix.Win.Controls.LayoutLogic.ResumeLayout(DayView.Parent)
