@@ -73,7 +73,11 @@ Public MustInherit Class GenericNumericEventAgent(Of T As {IFormattable, IConver
     Protected Overrides Function GetValueInRange(value As Object) As Object
         If IsNumeric(value) Then
             ' Non-numeric input never raises; it is replaced by DefaultValue.
-            Return Tool.Convert.ToValue(CStr(value), GetValueType())
+            Dim result = Tool.Convert.ToValue(CStr(value), GetValueType())
+            Dim valeur = CType(Convert.ChangeType(result, GetType(T)), T)
+            If valeur.CompareTo(Minimum) < 0 Then Return Minimum
+            If valeur.CompareTo(Maximum) > 0 Then Return Maximum
+            Return result
         Else
             Return DefaultValue
         End If
