@@ -19,7 +19,7 @@ Namespace Lexicon
         ''' </summary>
         Public Overrides Property OutputFileName As String
             Get
-                Return IO.Path.Combine(OutputBaseDirectory, String.Format(String.Format("{0}.{1}", OutputFileDisplayName, Extension)))
+                Return IO.Path.Combine(OutputBaseDirectory, String.Format("{0}.{1}", OutputFileDisplayName, Extension))
             End Get
             Set(value As String)
                 OutputBaseDirectory = IO.Path.GetDirectoryName(value)
