@@ -428,12 +428,12 @@ Partial Public Class NLightUIPlatformExtension
 		' Get the list of nLight profiles from the device.
 		Dim profileInfoCollection As NLightProfileInfoCollection = New NLightProfileInfoCollection()
 
-		' Read failures are swallowed on purpose to reach the empty-count check below, so an
-		' unreachable device shows the same "No nLight profiles available." message as one with no
-		' profiles.
+		' A read failure is reported and stops the import.
 		Try
 			profileInfoCollection.ReadFromDevice(resourceManager.Project.DevicePlatform.Device)
 		Catch ex As Exception
+			MessageBox.Show(ex.Message, ApplicationInformation.ApplicationName, MessageBoxButtons.OK, MessageBoxIcon.[Error])
+			Return
 		End Try
 
 		If profileInfoCollection.Count = 0 Then
@@ -741,11 +741,12 @@ Partial Public Class NLightUIPlatformExtension
 
 		' Get the list of nLight channels from the device.
 		Dim channelInfoCollection As NLightChannelInfoCollection = New NLightChannelInfoCollection()
-		' Read failures are swallowed, so they surface as the "No nLight channels available."
-		' message below.
+		' A read failure is reported and stops the import.
 		Try
 			channelInfoCollection.ReadFromDevice(resourceManager.Project.DevicePlatform.Device)
 		Catch ex As Exception
+			MessageBox.Show(ex.Message, ApplicationInformation.ApplicationName, MessageBoxButtons.OK, MessageBoxIcon.[Error])
+			Return
 		End Try
 
 		If channelInfoCollection.Count = 0 Then
