@@ -34,6 +34,34 @@ Public Class LexiconTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub WorkbookTranslatesTheEnumerationsOfASnippet()
+        Using folder As New TempFolder()
+            Dim snippetFile = Path.Combine(folder.Path, "Fan.sptx")
+            Dim book = Path.Combine(folder.Path, "Fan.xlsx")
+            Dim snippet As New Braretix.Gpl.Model.CodeLibrary.CodeSnippetPlaceHolder() With {.Snippet = New Braretix.Gpl.Model.Shapes.GraphicalObjectCollection()}
+            Dim speed As New Braretix.Gpl.Model.CustomEnumerations.Enumeration("Speed")
+            speed.Members.Add(New Braretix.Gpl.Model.CustomEnumerations.FixedValueEnumerationMember("Low", 1))
+            snippet.Enumerations.Add(speed)
+            snippet.SaveToFile(snippetFile)
+
+            Dim creation As New LexiconManager(LexiconConversionTasks.CreateExcelFile, Files(snippetFile, snippetFile), New LexiconExcelFileInfo(book, 2))
+            creation.Run()
+            Dim workbook As New ClosedXML.Excel.XLWorkbook(book)
+            Dim rows = workbook.Worksheet(1).RowsUsed()
+            rows.Single(Function(r) r.Cell(1).GetString() = "Enumeration.Custom[""Speed""].Name").Cell(3).Value = "Vitesse"
+            rows.Single(Function(r) r.Cell(1).GetString() = "Enumeration.Custom[""Speed""].Member[1].Name").Cell(3).Value = "Basse"
+            workbook.Save()
+
+            Dim translated = Path.Combine(Directory.CreateDirectory(Path.Combine(folder.Path, "Out")).FullName, "Fan.sptx")
+            Dim translation As New LexiconManager(LexiconConversionTasks.TranslateSnippetFile, Files(snippetFile, translated), New LexiconExcelFileInfo(book, 2))
+            translation.Run()
+            Dim enumeration = Braretix.Gpl.Model.CodeLibrary.CodeSnippetPlaceHolder.FromFile(translated).Enumerations.Single()
+            Assert.Equal("Vitesse", enumeration.Name)
+            Assert.Equal("Basse", enumeration.Members.Single().TextValue)
+        End Using
+    End Sub
+
     Private Shared Function Files(input As String, output As String) As Dictionary(Of String, Braretix.Gpl.Conversion.Lexicon.FileInfo)
         Return New Dictionary(Of String, Braretix.Gpl.Conversion.Lexicon.FileInfo) From {{input, New FolderBasedOutputFileInfo(input, output)}}
     End Function
