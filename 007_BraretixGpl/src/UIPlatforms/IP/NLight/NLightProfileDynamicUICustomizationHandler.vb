@@ -204,10 +204,11 @@ Namespace UIPlatforms.IP.NLight
 
             Dim availableProfiles = New NLightProfileInfoCollection
             Try
-                ' A failed read is not reported. If nothing was read, the user sees the
-                ' no-profiles warning below.
+                ' A failed read is reported and logged, and ends the selection.
                 availableProfiles.ReadFromDevice(project.DevicePlatform.Device)
             Catch ex As Exception
+                OnNLightResourceUpdateError(ex)
+                Exit Sub
             End Try
 
             If availableProfiles.Count = 0 Then
