@@ -36,4 +36,28 @@ Public Class GraphEditTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub ABlockCollapsedUnderAnotherKeepsItsPlaceInTheDrawingOrder()
+        Dim sheet As New DrawingDocument("Sheet")
+        Dim variable As New InternalVariable() With {.Location = New Point(96, 96)}
+        Dim other As New Absolute() With {.Location = New Point(384, 96)}
+        sheet.Shapes.Add(variable)
+        sheet.Shapes.Add(other)
+
+        Using form As New Form() With {.Size = New Size(800, 600)}, edit As New GraphEdit() With {.Dock = DockStyle.Fill}
+            form.Controls.Add(edit)
+            form.Show()
+            edit.Document = sheet
+            Application.DoEvents()
+
+            variable.Collapsed = True
+            Application.DoEvents()
+
+            ' The collapsed view takes the block's place, behind the block added after it.
+            Assert.Equal(2, edit.Shapes.Count)
+            Assert.Same(variable, edit.Shapes(0).LogicObject)
+            Assert.Same(other, edit.Shapes(1).LogicObject)
+        End Using
+    End Sub
+
 End Class
