@@ -114,6 +114,7 @@ Namespace Edit.Images
                         PaintItems(manager, g, False, tile)
                     Next
                 Next
+                clip.Dispose()
             End Using
         End Sub
 
