@@ -41,4 +41,19 @@ Public Class LayoutExpressionTests
         Assert.Equal(True, New JavaScriptExpressionEngine().Resolver.Resolve(New Expression("Variables.Zone.Temperature < Variables.Setpoint"), parameters))
     End Sub
 
+    <Fact>
+    Public Sub AVariableInsideARoundedSumCountsAsUsed()
+        Dim names As New HashSet(Of String)
+        DefaultLayoutExpressionHelper.TraverseAstNodeForVariableNames(New Expression("(Variables.Setpoint + 1).toFixed(1)").Parse(New JavaScriptExpressionEngine()).Root, names)
+
+        Assert.Contains("Setpoint", names)
+    End Sub
+
+    <Fact>
+    Public Sub RenamingAVariableWithADollarSignRewritesTheScript()
+        Dim renamed = DefaultLayoutExpressionHelper.RenameExpressionVariable(New Expression("Variables.Room$1 + 1"), "Room$1", "Room$2")
+
+        Assert.Equal("Variables.Room$2 + 1", renamed.Text)
+    End Sub
+
 End Class
