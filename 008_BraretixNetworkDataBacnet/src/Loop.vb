@@ -129,19 +129,19 @@ Public Class [Loop]
     <AsnOptional()> _
     Private m_DerivativeConstantUnits As GenericBacnetProperty(Of EngineeringUnits)
 
-    <AsnTagNumber(61)> _
+    <AsnTagNumber(14)> _
     <PropertyIdentifier(PropertyIdentifier.Bias)> _
     <AsnOptional()> _
     <ReadOnlyProperty(False)> _
     Private m_Bias As GenericBacnetProperty(Of Single)
 
-    <AsnTagNumber(68)> _
+    <AsnTagNumber(61)> _
     <PropertyIdentifier(PropertyIdentifier.MaximumOutput)> _
     <AsnOptional()> _
     <ReadOnlyProperty(False)> _
     Private m_MaximumOutput As GenericBacnetProperty(Of Single)
 
-    <AsnTagNumber(88)> _
+    <AsnTagNumber(68)> _
     <PropertyIdentifier(PropertyIdentifier.MinimumOutput)> _
     <AsnOptional()> _
     <ReadOnlyProperty(False)> _
@@ -151,7 +151,7 @@ Public Class [Loop]
     ''' Held as UInteger, so a negative priority cannot be stored, but any non-negative value,
     ''' zero included, passes through this field unchanged.
     ''' </summary>
-    <AsnTagNumber(22)> _
+    <AsnTagNumber(88)> _
     <PropertyIdentifier(PropertyIdentifier.PriorityForWriting)> _
     <ReadOnlyProperty(False)> _
     Private m_PriorityForWriting As GenericBacnetProperty(Of UInteger)
@@ -159,23 +159,23 @@ Public Class [Loop]
     ''' <summary>
     ''' CovIncrement is optional even though SupportsCovNotifications always returns True.
     ''' </summary>
-    <AsnTagNumber(113)> _
+    <AsnTagNumber(22)> _
     <PropertyIdentifier(PropertyIdentifier.CovIncrement)> _
     <AsnOptional()> _
     <ReadOnlyProperty(False)> _
     Private m_CovIncrement As GenericBacnetProperty(Of Single)
 
-    <AsnTagNumber(17)> _
+    <AsnTagNumber(113)> _
     <PropertyIdentifier(PropertyIdentifier.TimeDelay)> _
     <AsnOptional()> _
     Private m_TimeDelay As GenericBacnetProperty(Of UInteger)
 
-    <AsnTagNumber(34)> _
+    <AsnTagNumber(17)> _
     <PropertyIdentifier(PropertyIdentifier.NotificationClass)> _
     <AsnOptional()> _
     Private m_NotificationClass As GenericBacnetProperty(Of UInteger)
 
-    <AsnTagNumber(35)> _
+    <AsnTagNumber(34)> _
     <PropertyIdentifier(PropertyIdentifier.ErrorLimit)> _
     <AsnOptional()> _
     Private m_ErrorLimit As GenericBacnetProperty(Of Single)
@@ -184,17 +184,17 @@ Public Class [Loop]
     ''' EventEnable and AckedTransitions share the type BitString(Of EventTransitionBits).
     ''' Assigning one where the other was meant compiles without complaint.
     ''' </summary>
-    <AsnTagNumber(0)> _
+    <AsnTagNumber(35)> _
     <PropertyIdentifier(PropertyIdentifier.EventEnable)> _
     <AsnOptional()> _
     Private m_EventEnable As GenericBacnetProperty(Of BitString(Of EventTransitionBits))
 
-    <AsnTagNumber(72)> _
+    <AsnTagNumber(0)> _
     <PropertyIdentifier(PropertyIdentifier.AckedTransitions)> _
     <AsnOptional()> _
     Private m_AckedTransitions As GenericBacnetProperty(Of BitString(Of EventTransitionBits))
 
-    <AsnTagNumber(130)> _
+    <AsnTagNumber(72)> _
     <PropertyIdentifier(PropertyIdentifier.NotifyType)> _
     <AsnOptional()> _
     Private m_NotifyType As GenericBacnetProperty(Of NotifyType)
@@ -208,7 +208,7 @@ Public Class [Loop]
     ''' EventTimeStamps is the only field marked AsnSequenceOf, because its value is a
     ''' collection of TimeStamp entries rather than a single value.
     ''' </summary>
-    <AsnTagNumber(168)> _
+    <AsnTagNumber(130)> _
     <PropertyIdentifier(PropertyIdentifier.EventTimeStamps)> _
     <AsnSequenceOf()> _
     <AsnOptional()> _
