@@ -41,6 +41,12 @@ Public Class AsnCodecTests
     End Sub
 
     <Fact>
+    Public Sub AnEightByteUnsignedPastTheSignedRangeIsDecoded()
+        ' Unsigned (application tag 2, length 8 in the next byte) of 2^63 + 1, a counter's value.
+        Assert.Equal(9223372036854775809UL, AsnDecoder.Decode(GetType(UInt64), New Byte() {&H25, 8, &H80, 0, 0, 0, 0, 0, 0, 1}))
+    End Sub
+
+    <Fact>
     Public Sub ConstructedValueUsesContextTagsAndComesBack()
         Dim reference As New ObjectPropertyReference(New ObjectIdentifier(ObjectType.AnalogValue, 7), PropertyIdentifier.PresentValue, 3)
         Dim bytes = AsnEncoder.Encode(reference)
