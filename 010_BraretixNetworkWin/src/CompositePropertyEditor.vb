@@ -43,7 +43,7 @@ Public Class CompositePropertyEditor
 
 	Protected Overrides Sub BindToProperty(ByVal prop As ObjectProperty)
 		' A Nothing value also fails this check and throws.
-		If Not TypeOf prop.Value Is IObjectPropertyContainer Then
+		If prop IsNot Nothing AndAlso Not TypeOf prop.Value Is IObjectPropertyContainer Then
 			Throw New ArgumentException("The CompositePropertyEditor can only be bound to objects that implement IObjectPropertyContainer.")
 		End If
 
