@@ -141,12 +141,16 @@ Public Class BacnetIPCalendar
             MyBase.WriteData(value, offset)
             'default ipp convention
             Dim arrayBuffer As Byte() = Tool.Array.GetArrayInitializedByValue(Of Byte)(NameLength, 0)
-            ' Both limits apply: at most 32 characters, then at most 32 bytes. For example, 20
-            ' two-byte characters encode to 40 bytes, and only 32 are kept. A shorter name is
-            ' zero-padded.
+            ' Both limits apply: at most 32 characters, then at most 32 bytes ending on a whole
+            ' character. For example, 20 two-byte characters encode to 40 bytes, and only 32 are
+            ' kept. A shorter name is zero-padded.
             Dim temp As String = Name.Substring(0, Math.Min(NameLength, Name.Length))
             Dim nameBytes As Byte() = Encoding.UTF8.GetBytes(temp)
-            Array.Copy(nameBytes, 0, arrayBuffer, 0, Math.Min(nameBytes.Length, NameLength))
+            Dim copyLength As Integer = Math.Min(nameBytes.Length, NameLength)
+            While copyLength > 0 AndAlso copyLength < nameBytes.Length AndAlso (nameBytes(copyLength) And &HC0) = &H80
+                copyLength -= 1
+            End While
+            Array.Copy(nameBytes, 0, arrayBuffer, 0, copyLength)
             Array.Copy(arrayBuffer, 0, value, offset + nameOffset, arrayBuffer.Length)
             ' Flag 1 tells ReadData to read the stored name back.
             value(offset + nameOffset + NameLength) = CType(1, Byte)
