@@ -140,8 +140,11 @@ Public Class BacnetIPObjectCreator
 	''' </summary>
 	''' <param name="index">The index of the Schedule.</param>
 	Public Function GetScheduleVisibleByte(ByVal index As Integer) As Byte
-		' Reads one byte at the offset the dimension computes for this schedule index.
-		Return ReadBinaryArrayFromDevice(SchedulerDimension.GetScheduleVisibleByteOffset(index), 1)(0)
+		' Reads one byte at the offset the dimension computes for this schedule index; a failed
+		' read gives the hidden marker, as an offline device does.
+		Dim data As Byte() = ReadBinaryArrayFromDevice(SchedulerDimension.GetScheduleVisibleByteOffset(index), 1)
+		If data Is Nothing Then Return BacnetIPSchedule.BacnetObjectTypeHidden
+		Return data(0)
 	End Function
 
 	''' <summary>
@@ -149,8 +152,11 @@ Public Class BacnetIPObjectCreator
 	''' </summary>
 	''' <param name="index">The index of the calendar.</param>
 	Public Function GetCalendarVisibleByte(ByVal index As Integer) As Byte
-		' Reads one byte at the offset the dimension computes for this calendar index.
-		Return ReadBinaryArrayFromDevice(SchedulerDimension.GetCalendarVisibleByteOffset(index), 1)(0)
+		' Reads one byte at the offset the dimension computes for this calendar index; a failed
+		' read gives 255, as an offline device does.
+		Dim data As Byte() = ReadBinaryArrayFromDevice(SchedulerDimension.GetCalendarVisibleByteOffset(index), 1)
+		If data Is Nothing Then Return &HFF
+		Return data(0)
 	End Function
 
 	''' <inheritdoc />
