@@ -59,9 +59,9 @@ Public Class BacnetIPTimeValue
         If Me.EndOfPeriod Then
             returnValue.Value = Nothing
         Else
-            ' For Boolean schedules any value above 0 becomes True: 1 gives True, while 0 or -1
-            ' give False.
-            returnValue.Value = If(type = ScheduleType.Boolean, CInt(Me.Value) > 0, Me.Value)
+            ' For Boolean schedules any nonzero value becomes True: 1 and the Boolean True (-1 as
+            ' an integer) give True, while 0 gives False.
+            returnValue.Value = If(type = ScheduleType.Boolean, CInt(Me.Value) <> 0, Me.Value)
         End If
 
         Return returnValue
