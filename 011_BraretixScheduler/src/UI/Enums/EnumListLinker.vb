@@ -65,6 +65,7 @@ Public Class EnumListLinker
 
     Public Overrides Sub SetControlValue()
         Dim objectDestination As Object = DestinationObjectInfo.GetValue(DestinationOwner, Nothing)
+        If objectDestination Is Nothing Then Return
         ' Unlike GetControlValue, this assumes CheckingPropertyInfo is set.
         Dim valueFound As Object = Convert.ChangeType(DestinationPropertyInfo.GetValue(objectDestination, Nothing), CheckingPropertyInfo.PropertyType)
         For Each entry As Object In CType(SourceControl.GetType.InvokeMember(Me.ListPropertyName, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.GetProperty Or Reflection.BindingFlags.Public, Nothing, SourceControl, Nothing), System.Collections.IEnumerable)
