@@ -24,4 +24,23 @@ Public Class SchedulerStartTests
         Braretix.Scheduler.SchedulerApplication.Instance?.Dispose()
     End Sub
 
+    <Fact>
+    Public Sub UnderEnglishUnitedStatesTheTimesShowHoursMinutesAndTheDesignator()
+        Dim culture = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-US")
+        Try
+            Braretix.Scheduler.SchedulerApplicationRuntimeManager.InitializeDll(New String() {}, True)
+            Using form As New Braretix.Scheduler.Main()
+                form.Show()
+                Application.DoEvents()
+                ' Its long time pattern is "h:mm:ss tt": the seconds go with their separator.
+                Assert.Equal("h:mm tt", Braretix.Scheduler.SchedulerApplication.Instance.TimeFormat)
+                form.Close()
+            End Using
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+            Braretix.Scheduler.SchedulerApplication.Instance?.Dispose()
+        End Try
+    End Sub
+
 End Class
