@@ -347,7 +347,7 @@ Namespace Configuration.IP
                         point.Id.Value = randomValue
                         point.Id.Save()
                     End If
-                Loop While point.Id.Value = 0
+                Loop While point.Id.Value <= 0
             End If
         End Sub
 
