@@ -478,7 +478,7 @@ Namespace Configuration.IP
                         point.Id.Value = newId
                         point.Id.Save()
                     End If
-                Loop While point.Id.Value = 0
+                Loop While point.Id.Value <= 0
             End If
         End Sub
 
