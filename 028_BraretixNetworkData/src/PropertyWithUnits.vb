@@ -203,6 +203,7 @@ Public Class PropertyWithUnits(Of T)
     ''' Defines the base unit for this movable property.
     ''' </summary>
     Public Sub SetBaseUnits(ByVal units As Unit) Implements IPropertyWithUnits.SetBaseUnits
+        Dim previousBaseUnits As Unit = m_BaseUnits
         m_BaseUnits = units
         If FreezeUnits Then
             ' Value is read before the current units change, so the event carries the old
@@ -212,7 +213,7 @@ Public Class PropertyWithUnits(Of T)
             m_CurrentUnits = m_BaseUnits
             OnValueChanged(New Braretix.Shared.Properties.PropertyValueChangedEventArgs(Me, oldValue, Value))
         Else
-            If m_CurrentUnits IsNot Nothing AndAlso BaseUnits IsNot Nothing AndAlso units.Group Is m_BaseUnits.Group Then
+            If m_CurrentUnits IsNot Nothing AndAlso units IsNot Nothing AndAlso previousBaseUnits IsNot Nothing AndAlso units.Group Is previousBaseUnits.Group Then
                 ' Assigning Units to itself re-raises the value-changed event without changing
                 ' the units.
                 Me.Units = Me.Units
