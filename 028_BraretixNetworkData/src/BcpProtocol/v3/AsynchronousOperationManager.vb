@@ -45,6 +45,7 @@ Namespace BcpProtocol.v3
 
         Public Sub Start()
             If Not m_Running Then
+                m_ResetEvent = New Threading.AutoResetEvent(False)
                 AddHandler m_CommunicationManager.MessageReceived, AddressOf OnMessageReceived
                 InternalStart()
 
