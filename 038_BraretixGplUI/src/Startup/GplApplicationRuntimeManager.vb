@@ -295,7 +295,7 @@ Namespace Startup
 
                 Dim output As New StringBuilder()
 
-                Dim builderProcess As New Process
+                Using builderProcess As New Process
                 builderProcess.StartInfo = New ProcessStartInfo()
                 builderProcess.StartInfo.FileName = Path.Combine(Application.StartupPath, "Braretix.Gpl.XmlDrfBuilder.exe")
                 builderProcess.StartInfo.Arguments = BuildXmlDrfBuilderArguments()
@@ -332,6 +332,7 @@ Namespace Startup
                 If builderProcess.ExitCode <> 0 Then
                     Throw New Exception("Execution of Braretix.Gpl.XmlDrfBuilder.exe failed with the folowing output:" & vbCrLf & vbCrLf & output.ToString())
                 End If
+                End Using
             Catch ex As Exception
                 ' Every failure, including a timeout or a nonzero exit code, is only logged.
                 ' Startup continues with whatever files the sandbox catalog already holds.
