@@ -595,7 +595,7 @@ Public Class LnsDeviceTemplateManager
             ' intact.
             Dim lonworksPath As String = System.IO.Path.Combine(LonWorksUtils.GetLonWorksPath, "bin\XIF32BIN")
             Dim info As New ProcessStartInfo
-            Dim runningProcess As New Process
+            Using runningProcess As New Process
 
             info.FileName = lonworksPath
             info.Arguments = """" & file & """ """ & System.IO.Path.ChangeExtension(file, "xfb") & """"
@@ -604,6 +604,7 @@ Public Class LnsDeviceTemplateManager
             runningProcess.Start()
             ' Blocks until the compiler process has ended.
             runningProcess.WaitForExit()
+            End Using
 
             System.Threading.Thread.Sleep(200)
 
