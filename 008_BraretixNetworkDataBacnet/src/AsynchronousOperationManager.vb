@@ -22,7 +22,6 @@ Public MustInherit Class AsynchronousOperationManager
 
     Protected Sub New(server As BacnetObjectServer, timeOut As Integer)
         Me.m_ResponsesToProcess = New Queue(Of Object)()
-        Me.m_ResetEvent = New AutoResetEvent(False)
         Me.m_Server = server
         ' timeOut is in seconds; zero or a negative value creates no timer, so the run ends only
         ' through Stop. Example: 5 gives 5000 ms.

@@ -1,5 +1,5 @@
 ''' <summary>
-''' AnyValue below takes 10, the any-value choice tag, so it is distinct from BooleanValue.
+''' AnyValue below takes 10, the any-value choice tag.
 ''' </summary>
 Public Enum TrendLogRecordType
 

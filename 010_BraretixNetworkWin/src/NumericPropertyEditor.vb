@@ -344,22 +344,23 @@ Public Class NumericPropertyEditor
     Private Sub cbUnits_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cbUnits.SelectedIndexChanged
         If (Me.m_Loading) Then Return
 
+        Dim rangeUnits As Unit = If(CType(BoundProperty, IPropertyWithUnits).BaseUnits, CType(BoundProperty, IPropertyWithUnits).Units)
         If (BoundProperty.HasAttribute(GetType(RangeAttribute), True)) Then
             Dim RangeAttribute As RangeAttribute = CType(BoundProperty.GetAttribute(GetType(RangeAttribute), True), RangeAttribute)
             ' Bounds at the Single limits mean "unbounded". They are not converted, so they keep
             ' showing as infinity.
             If (RangeAttribute.MinimumValue > Single.MinValue) Then
-                Me.m_CurrentMinimumValue = If(CType(BoundProperty, IPropertyWithUnits).BaseUnits, CType(BoundProperty, IPropertyWithUnits).Units).ConvertValue(RangeAttribute.MinimumValue, CType(cbUnits.SelectedItem, Unit))
+                Me.m_CurrentMinimumValue = rangeUnits.ConvertValue(RangeAttribute.MinimumValue, CType(cbUnits.SelectedItem, Unit))
             End If
             If (RangeAttribute.MaximumValue < Single.MaxValue) Then
-                Me.m_CurrentMaximumValue = If(CType(BoundProperty, IPropertyWithUnits).BaseUnits, CType(BoundProperty, IPropertyWithUnits).Units).ConvertValue(RangeAttribute.MaximumValue, CType(cbUnits.SelectedItem, Unit))
+                Me.m_CurrentMaximumValue = rangeUnits.ConvertValue(RangeAttribute.MaximumValue, CType(cbUnits.SelectedItem, Unit))
             End If
         Else
             If (MinimumValue > Single.MinValue) Then
-                Me.m_CurrentMinimumValue = If(CType(BoundProperty, IPropertyWithUnits).BaseUnits, CType(BoundProperty, IPropertyWithUnits).Units).ConvertValue(MinimumValue, CType(cbUnits.SelectedItem, Unit))
+                Me.m_CurrentMinimumValue = rangeUnits.ConvertValue(MinimumValue, CType(cbUnits.SelectedItem, Unit))
             End If
             If (MaximumValue < Single.MaxValue) Then
-                Me.m_CurrentMaximumValue = If(CType(BoundProperty, IPropertyWithUnits).BaseUnits, CType(BoundProperty, IPropertyWithUnits).Units).ConvertValue(MaximumValue, CType(cbUnits.SelectedItem, Unit))
+                Me.m_CurrentMaximumValue = rangeUnits.ConvertValue(MaximumValue, CType(cbUnits.SelectedItem, Unit))
             End If
         End If
         ' The units are assigned only after the range has been converted, because without base

@@ -51,7 +51,7 @@ Public Class ObjectValidationScope
   Protected Overridable Sub Dispose(disposing As Boolean)
     If Not m_Disposed Then
       ' A newer scope may have replaced this one; only unregister when the context still maps here.
-      If _ScopeContexts.ContainsKey(Me.Context) AndAlso _ScopeContexts(Me.Context) Is Me Then _ScopeContexts.Remove(Me.Context)
+      If GetScopeFromContext(Me.Context) Is Me Then _ScopeContexts.Remove(Me.Context)
     End If
 
     m_Disposed = True

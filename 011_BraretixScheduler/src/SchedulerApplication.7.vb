@@ -300,8 +300,8 @@ Partial Public Class SchedulerApplication
     End Sub
 
     ''' <summary>
-    ''' ClearInfo resets the count, so the message is cleared on the tick count it was given. Elapsed runs on
-    ''' a thread-pool thread unless SynchronizingObject is set.
+    ''' ClearInfo resets the count, so the message is cleared on the tick count it was given.
+    ''' Elapsed runs on a thread-pool thread unless SynchronizingObject is set.
     ''' </summary>
     Private Sub InfoClearTimer_Elapsed(ByVal sender As Object, ByVal e As System.Timers.ElapsedEventArgs) Handles InfoClearTimer.Elapsed
         InfoClearTimerCount = InfoClearTimerCount + 1

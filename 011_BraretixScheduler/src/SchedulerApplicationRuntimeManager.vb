@@ -188,21 +188,21 @@ Public Class SchedulerApplicationRuntimeManager
 	Private Sub RefreshSandboxRuntimeXmlCatalog()
 		Try
 			Using builderProcess As New Process()
-			builderProcess.StartInfo = New ProcessStartInfo()
-			builderProcess.StartInfo.FileName = Path.Combine(Application.StartupPath, "Braretix.Gpl.XmlDrfBuilder.exe")
-			builderProcess.StartInfo.Arguments = BuildXmlDrfBuilderArguments()
-			builderProcess.StartInfo.RedirectStandardOutput = False
-			builderProcess.StartInfo.UseShellExecute = False
-			builderProcess.StartInfo.WindowStyle = ProcessWindowStyle.Hidden
-			builderProcess.StartInfo.CreateNoWindow = True
-			builderProcess.Start()
-			' Startup blocks here until the builder exits, with no timeout.
-			builderProcess.WaitForExit()
-			' A non-zero exit is turned into an exception so it goes through the same logging
-			' as a failed start. Startup continues either way.
-			If (builderProcess.ExitCode <> 0) Then
-				Throw New Exception("Execution of Braretix.Gpl.XmlDrfBuilder.exe failed!")
-			End If
+				builderProcess.StartInfo = New ProcessStartInfo()
+				builderProcess.StartInfo.FileName = Path.Combine(Application.StartupPath, "Braretix.Gpl.XmlDrfBuilder.exe")
+				builderProcess.StartInfo.Arguments = BuildXmlDrfBuilderArguments()
+				builderProcess.StartInfo.RedirectStandardOutput = False
+				builderProcess.StartInfo.UseShellExecute = False
+				builderProcess.StartInfo.WindowStyle = ProcessWindowStyle.Hidden
+				builderProcess.StartInfo.CreateNoWindow = True
+				builderProcess.Start()
+				' Startup blocks here until the builder exits, with no timeout.
+				builderProcess.WaitForExit()
+				' A non-zero exit is turned into an exception so it goes through the same logging
+				' as a failed start. Startup continues either way.
+				If (builderProcess.ExitCode <> 0) Then
+					Throw New Exception("Execution of Braretix.Gpl.XmlDrfBuilder.exe failed!")
+				End If
 			End Using
 
 		Catch ex As Exception

@@ -39,9 +39,9 @@ Public Class LexiconTests
         Using folder As New TempFolder()
             Dim snippetFile = Path.Combine(folder.Path, "Fan.sptx")
             Dim book = Path.Combine(folder.Path, "Fan.xlsx")
-            Dim snippet As New Braretix.Gpl.Model.CodeLibrary.CodeSnippetPlaceHolder() With {.Snippet = New Braretix.Gpl.Model.Shapes.GraphicalObjectCollection()}
-            Dim speed As New Braretix.Gpl.Model.CustomEnumerations.Enumeration("Speed")
-            speed.Members.Add(New Braretix.Gpl.Model.CustomEnumerations.FixedValueEnumerationMember("Low", 1))
+            Dim snippet As New CodeLibrary.CodeSnippetPlaceHolder() With {.Snippet = New Shapes.GraphicalObjectCollection()}
+            Dim speed As New CustomEnumerations.Enumeration("Speed")
+            speed.Members.Add(New CustomEnumerations.FixedValueEnumerationMember("Low", 1))
             snippet.Enumerations.Add(speed)
             snippet.SaveToFile(snippetFile)
 
@@ -56,7 +56,7 @@ Public Class LexiconTests
             Dim translated = Path.Combine(Directory.CreateDirectory(Path.Combine(folder.Path, "Out")).FullName, "Fan.sptx")
             Dim translation As New LexiconManager(LexiconConversionTasks.TranslateSnippetFile, Files(snippetFile, translated), New LexiconExcelFileInfo(book, 2))
             translation.Run()
-            Dim enumeration = Braretix.Gpl.Model.CodeLibrary.CodeSnippetPlaceHolder.FromFile(translated).Enumerations.Single()
+            Dim enumeration = CodeLibrary.CodeSnippetPlaceHolder.FromFile(translated).Enumerations.Single()
             Assert.Equal("Vitesse", enumeration.Name)
             Assert.Equal("Basse", enumeration.Members.Single().TextValue)
         End Using

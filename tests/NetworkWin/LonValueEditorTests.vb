@@ -9,9 +9,9 @@ Public Class LonValueEditorTests
     Public Sub AFieldBoundToTheMultipleValueEditorShowsItsValue()
         ' A one-byte scalar field, described as a type file describes it (its setters are the reader's).
         Dim info As New NodeInfo()
-        For Each setting In {("Type", CObj(NodeType.UnsignedShort)), ("Size", CObj(1)), ("Name", CObj("Speed"))}
-            GetType(NodeInfo).GetProperty(setting.Item1).SetValue(info, setting.Item2)
-        Next
+        GetType(NodeInfo).GetProperty("Type").SetValue(info, NodeType.UnsignedShort)
+        GetType(NodeInfo).GetProperty("Size").SetValue(info, 1)
+        GetType(NodeInfo).GetProperty("Name").SetValue(info, "Speed")
         Dim field As New ScalarTreeNode(Nothing, info, 0, 255, 1, 0, 0)
         field.Value = 42
 

@@ -12,7 +12,6 @@ Public Class EnOceanLearnTests
     ''' <summary>The controller's REST link: it starts learn job 7, reports the job done and answers the learned device.</summary>
     Private Class ControllerRest
         Implements IRestCommunicationService
-        Public LearnedDevice As String = "{""device-id"":""0180ABCD"",""rssi"":-60}"
         Public LearnRefusal As IRestResponse
         Public Property Owner As INetworkObject Implements IService.Owner
         Public Property RequestErrorHandler As IRestRequestErrorHandler Implements IRestCommunicationService.RequestErrorHandler
@@ -37,7 +36,7 @@ Public Class EnOceanLearnTests
             Throw New NotSupportedException()
         End Function
         Public Function SendGetRequest(Of T As New)(path As String, version As UInteger) As IRestResponse(Of T) Implements IRestCommunicationService.SendGetRequest
-            If path = "services/enocean/learned-device" Then Return New RestResponse(Of T) With {.Content = LearnedDevice, .StatusCode = Net.HttpStatusCode.OK}
+            If path = "services/enocean/learned-device" Then Return New RestResponse(Of T) With {.Content = "{""device-id"":""0180ABCD"",""rssi"":-60}", .StatusCode = Net.HttpStatusCode.OK}
             ' The job state: a job the controller no longer reports is taken as done.
             Throw New NotSupportedException()
         End Function

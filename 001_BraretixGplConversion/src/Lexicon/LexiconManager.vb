@@ -1050,13 +1050,8 @@ Namespace Lexicon
                     FillTranslatedEnumFormat(en, lexicon, taskInfo, enums)
                 Next
                 For Each en In snippet.Enumerations
-                    If enums.ContainsKey(en.Key) Then
-                        Dim translated = enums(en.Key)
-                        en.Name = translated.Name
-                        For index As Integer = 0 To en.Members.Count - 1
-                            en.Members.Item(index).TextValue = translated.Members.Item(index).TextValue
-                        Next
-                    End If
+                    Dim translated As Enumeration = Nothing
+                    If enums.TryGetValue(en.Key, translated) Then CopyTranslatedEnumeration(en, translated)
                 Next
                 Result.Add(taskInfo)
                 snippet.TaskSummaryInfos.Add(taskInfo)
@@ -1065,6 +1060,16 @@ Namespace Lexicon
             End Try
             Return Result
         End Function
+
+        ''' <summary>
+        ''' The enumeration takes the translated name and the TextValue of each member by position.
+        ''' </summary>
+        Private Shared Sub CopyTranslatedEnumeration(target As Enumeration, translated As Enumeration)
+            target.Name = translated.Name
+            For index As Integer = 0 To target.Members.Count - 1
+                target.Members.Item(index).TextValue = translated.Members.Item(index).TextValue
+            Next
+        End Sub
 
         ''' <summary>
         ''' The enumerations are translated on copies collected in enums by key. Afterwards the
@@ -1088,12 +1093,7 @@ Namespace Lexicon
                 For Each kvp In enums
                     Dim enume = gfx.Project.CustomEnumerations.GetEnumerationFromKey(kvp.Key)
                     If Not enume Is Nothing Then
-                        enume.Name = kvp.Value.Name
-                        For index As Integer = 0 To enume.Members.Count - 1
-                            Dim oldmember = enume.Members.Item(index)
-                            Dim newmember = kvp.Value.Members.Item(index)
-                            oldmember.TextValue = newmember.TextValue
-                        Next
+                        CopyTranslatedEnumeration(enume, kvp.Value)
                     End If
                 Next
                 Result.Add(taskInfo)

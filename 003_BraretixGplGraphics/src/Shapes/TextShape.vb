@@ -217,14 +217,7 @@ Namespace Shapes
             MinimumWidth = CInt(manager.Size(Sizes.Port).Width)
 
             'definimos la fuente de acuerdo a la resolucion
-            Select Case GlobalManager.SystemPDI.Y
-                Case Is > 120
-                    Me.Font = New Font(modelShape.Font.FontFamily.Name, modelShape.Font.Size - 2)
-                Case Is > 96
-                    Me.Font = New Font(modelShape.Font.FontFamily.Name, modelShape.Font.Size - 1)
-                Case Else
-                    Me.Font = modelShape.Font
-            End Select
+            Me.Font = GetDpiFont(modelShape.Font)
             If Me.Font IsNot modelShape.Font Then m_ScaledFont = Me.Font
 
             ' This runs before the format is set, because it uses only Text, UseRtf and the port
@@ -436,6 +429,20 @@ Namespace Shapes
         End Function
 
         'esta rutina escucha ante cualquier cambio en la información visible de la shape
+        ''' <summary>
+        ''' The font one point smaller above 96 DPI and two above 120 DPI, else the font itself.
+        ''' </summary>
+        Private Shared Function GetDpiFont(ByVal font As Font) As Font
+            Select Case GlobalManager.SystemPDI.Y
+                Case Is > 120
+                    Return New Font(font.FontFamily.Name, font.Size - 2)
+                Case Is > 96
+                    Return New Font(font.FontFamily.Name, font.Size - 1)
+                Case Else
+                    Return font
+            End Select
+        End Function
+
         Private Sub m_ShapeLink_PropertyChanged(sender As Object, e As Model.PropertyChangedEventArgs) Handles m_ShapeLink.PropertyChanged
             ' Every case forwards the change through OnPropertyChanged except UseRtf, which only
             ' re-runs AdjustSize.
@@ -465,13 +472,8 @@ Namespace Shapes
                     m_ScaledFont = Nothing
                     Me.Font = m_ShapeLink.Font
                     If m_Font IsNot Nothing Then
-                        Select Case GlobalManager.SystemPDI.Y
-                            Case Is > 120
-                                m_ScaledFont = New Font(m_Font.FontFamily.Name, m_Font.Size - 2)
-                            Case Is > 96
-                                m_ScaledFont = New Font(m_Font.FontFamily.Name, m_Font.Size - 1)
-                        End Select
-                        If m_ScaledFont IsNot Nothing Then Me.Font = m_ScaledFont
+                        Me.Font = GetDpiFont(m_ShapeLink.Font)
+                        If Me.Font IsNot m_ShapeLink.Font Then m_ScaledFont = Me.Font
                     End If
                     If oldFont IsNot Nothing Then oldFont.Dispose()
                     OnPropertyChanged(Me, e)

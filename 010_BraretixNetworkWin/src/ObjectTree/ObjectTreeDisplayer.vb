@@ -579,7 +579,7 @@ Public Class ObjectTreeDisplayer
             If Not (m_CurrentMultipleSelection Is Nothing) Then
                 action.InvokeAction(m_CurrentMultipleSelection)
             ElseIf utvObjects.SelectedNodes.Count > 0 Then
-                ' At least one node must be selected when an action runs on a single object.
+                ' An action on a single object runs only when a node is selected.
                 action.InvokeAction(DirectCast(utvObjects.SelectedNodes(0).Tag, IDisplayableObject))
             End If
         Finally
@@ -1219,12 +1219,8 @@ Public Class ObjectTreeDisplayer
         Next
 
         ' Remove the node.
-        For Each child As UltraTreeNode In node.Nodes
-            RemoveObjectNodesFromCache(child)
-        Next
+        RemoveObjectNodesFromCache(node)
         node.Remove()
-
-        m_ObjectNodes.Remove(DirectCast(node.Tag, IDisplayableObject))
 
     End Sub
 
@@ -1550,10 +1546,8 @@ Public Class ObjectTreeDisplayer
             For Each child As UltraTreeNode In node.Nodes
                 RefreshNode(child, True)
             Next
-            m_ModifyingNodeText = False
-        Else
-            m_ModifyingNodeText = False
         End If
+        m_ModifyingNodeText = False
 
     End Sub
 #End Region

@@ -109,12 +109,12 @@ Namespace PlatForms
             ' Init list values
             Braretix.Scheduler.Tool.[Enum].Clear()
             Device = value
-            ' Set before InitializeDeviceConfig runs, so InitializeData already sees this
-            ' instance.
             If DataManager.Instance IsNot Nothing AndAlso value IsNot DataManager.Instance.Device Then
                 DataManager.Instance.Calendars.Clear()
                 DataManager.Instance.Schedules.Clear()
             End If
+            ' Set before InitializeDeviceConfig runs, so InitializeData already sees this
+            ' instance.
             DataManager.Instance = Me 'pour avoir juste une instance
             ' Follows the culture at construction time; a later culture change does not update it.
             DateFormat = System.Globalization.CultureInfo.CurrentCulture.DateTimeFormat.ShortDatePattern

@@ -290,6 +290,18 @@ Friend NotInheritable Class Convert
 
     End Function
 
+    ''' <summary>
+    ''' How many bytes of a UTF-8 text fit in maxLength without cutting a character in two.
+    ''' </summary>
+    Public Shared Function GetUtf8CutLength(bytes As Byte(), maxLength As Integer) As Integer
+        Dim length As Integer = System.Math.Min(bytes.Length, maxLength)
+        ' A continuation byte (10xxxxxx) at the cut belongs to the character before it.
+        While length > 0 AndAlso length < bytes.Length AndAlso (bytes(length) And &HC0) = &H80
+            length -= 1
+        End While
+        Return length
+    End Function
+
     Public Shared Function ToListIntervals(items As Braretix.Network.Data.Bacnet.TimeValue()) As List(Of Generic.Couple(Of Date, Date))
 
         Dim result = New List(Of Generic.Couple(Of Date, Date))

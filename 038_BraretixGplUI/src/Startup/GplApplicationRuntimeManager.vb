@@ -296,42 +296,42 @@ Namespace Startup
                 Dim output As New StringBuilder()
 
                 Using builderProcess As New Process
-                builderProcess.StartInfo = New ProcessStartInfo()
-                builderProcess.StartInfo.FileName = Path.Combine(Application.StartupPath, "Braretix.Gpl.XmlDrfBuilder.exe")
-                builderProcess.StartInfo.Arguments = BuildXmlDrfBuilderArguments()
-                builderProcess.StartInfo.RedirectStandardOutput = False
+                    builderProcess.StartInfo = New ProcessStartInfo()
+                    builderProcess.StartInfo.FileName = Path.Combine(Application.StartupPath, "Braretix.Gpl.XmlDrfBuilder.exe")
+                    builderProcess.StartInfo.Arguments = BuildXmlDrfBuilderArguments()
+                    builderProcess.StartInfo.RedirectStandardOutput = False
 
-                builderProcess.StartInfo.UseShellExecute = False
-                builderProcess.StartInfo.WindowStyle = ProcessWindowStyle.Hidden
-                builderProcess.StartInfo.CreateNoWindow = True
-                ' Overrides the False set above. Redirection, which BeginOutputReadLine needs,
-                ' only works because UseShellExecute is False.
-                builderProcess.StartInfo.RedirectStandardOutput = True
+                    builderProcess.StartInfo.UseShellExecute = False
+                    builderProcess.StartInfo.WindowStyle = ProcessWindowStyle.Hidden
+                    builderProcess.StartInfo.CreateNoWindow = True
+                    ' Overrides the False set above. Redirection, which BeginOutputReadLine needs,
+                    ' only works because UseShellExecute is False.
+                    builderProcess.StartInfo.RedirectStandardOutput = True
 
-                ' At end of stream e.Data is Nothing, which adds one empty line.
-                AddHandler builderProcess.OutputDataReceived, Sub(sender, e) output.AppendLine(e.Data)
+                    ' At end of stream e.Data is Nothing, which adds one empty line.
+                    AddHandler builderProcess.OutputDataReceived, Sub(sender, e) output.AppendLine(e.Data)
 
-                ' Launch the process. This executable is set by the DrfFileManager to be the only instance that operates on an archive file
-                builderProcess.Start()
-                builderProcess.BeginOutputReadLine()
+                    ' Launch the process. This executable is set by the DrfFileManager to be the only instance that operates on an archive file
+                    builderProcess.Start()
+                    builderProcess.BeginOutputReadLine()
 
-                ' WaitForExit with a timeout can return before the async output handler has
-                ' received every line. The parameterless call also waits for the redirected output
-                ' to end, so the failure text below is complete.
-                If builderProcess.WaitForExit(XmlDrfBuilderExecutionTimeout) Then
+                    ' WaitForExit with a timeout can return before the async output handler has
+                    ' received every line. The parameterless call also waits for the redirected output
+                    ' to end, so the failure text below is complete.
+                    If builderProcess.WaitForExit(XmlDrfBuilderExecutionTimeout) Then
 
-                    ' Make sure that all the output was received
-                    builderProcess.WaitForExit()
-                Else
+                        ' Make sure that all the output was received
+                        builderProcess.WaitForExit()
+                    Else
 
-                    ' When not terminating in a reasonable time, the process gets killed
-                    builderProcess.Kill()
-                    Throw New Exception("Execution of Braretix.Gpl.XmlDrfBuilder.exe took too long to terminate by its own. Therefore it has been killed!")
-                End If
+                        ' When not terminating in a reasonable time, the process gets killed
+                        builderProcess.Kill()
+                        Throw New Exception("Execution of Braretix.Gpl.XmlDrfBuilder.exe took too long to terminate by its own. Therefore it has been killed!")
+                    End If
 
-                If builderProcess.ExitCode <> 0 Then
-                    Throw New Exception("Execution of Braretix.Gpl.XmlDrfBuilder.exe failed with the folowing output:" & vbCrLf & vbCrLf & output.ToString())
-                End If
+                    If builderProcess.ExitCode <> 0 Then
+                        Throw New Exception("Execution of Braretix.Gpl.XmlDrfBuilder.exe failed with the folowing output:" & vbCrLf & vbCrLf & output.ToString())
+                    End If
                 End Using
             Catch ex As Exception
                 ' Every failure, including a timeout or a nonzero exit code, is only logged.

@@ -104,8 +104,8 @@ Namespace Edit.Formats
                 If Not m_Formats(Format) Is Nothing Then m_Formats(Format).Dispose()
                 m_Formats(Format) = CType(formats(Format).Clone, StringFormat)
             Next
+            DisposeFonts()
             For Font As Integer = 1 To System.Enum.GetNames(GetType(Enums.Fonts)).Length - 1
-                If Not m_Fonts(Font) Is Nothing Then m_Fonts(Font).Dispose()
                 m_Fonts(Font) = Me.GetFont(Fonts(Font), FontSize * _zoom, Fonts(Font).Style)
             Next
         End Sub

@@ -1093,8 +1093,9 @@ Namespace Edit.Links
         Public Sub AllocateInputPort(ByVal port As InputPort)
             If Me.IsValidLocation(port.PortLocation) Then
                 Dim ptIndex As Point = GetIndexPoint(port.PortLocation)
-                Me.UpdateHorizontalAvailability(ptIndex.Y, Math.Max(Me.m_HorizontalLowerBound, ptIndex.X - 1), ptIndex.X, Fields.PortOccupied)
-                Me.m_VerticalFields(Math.Max(Me.m_HorizontalLowerBound, ptIndex.X - 1), ptIndex.Y) = Me.m_VerticalFields(Math.Max(Me.m_HorizontalLowerBound, ptIndex.X - 1), ptIndex.Y) Or Fields.PortOccupied
+                Dim column As Integer = Math.Max(Me.m_HorizontalLowerBound, ptIndex.X - 1)
+                Me.UpdateHorizontalAvailability(ptIndex.Y, column, ptIndex.X, Fields.PortOccupied)
+                Me.m_VerticalFields(column, ptIndex.Y) = Me.m_VerticalFields(column, ptIndex.Y) Or Fields.PortOccupied
             End If
         End Sub
 

@@ -13,8 +13,6 @@ Public Class DefaultLayoutReorderForm
     Private WithEvents m_DrawFilter As New TreeViewDrawFilter
     Private m_Model As DefaultLayoutTree
 
-    Private Declare Function DestroyIcon Lib "user32.dll" (ByVal hIcon As IntPtr) As Boolean
-
     Private WithEvents m_HelpProvider As New Braretix.Win.Forms.HelpProvider
 #End Region
 
@@ -23,16 +21,7 @@ Public Class DefaultLayoutReorderForm
     Public Sub New(ByVal model As DefaultLayoutTree)
         InitializeComponent()
 
-        Dim hIcon As IntPtr = Braretix.Gpl.UI.GplApplication.GetApplicationImage("ReorderSmall").GetHicon
-        Using tempIcon As Drawing.Icon = Drawing.Icon.FromHandle(hIcon)
-            Me.Icon = CType(tempIcon.Clone(), Drawing.Icon)
-        End Using
-        Try
-            DestroyIcon(hIcon)
-        Catch ex As EntryPointNotFoundException
-            ' No user32 (not Windows): the handle cannot be destroyed from here.
-        Catch ex As DllNotFoundException
-        End Try
+        Me.Icon = Braretix.Shared.Tools.ImageTools.CreateIconFromImage(Braretix.Gpl.UI.GplApplication.GetApplicationImage("ReorderSmall"), New Drawing.Size(16, 16))
 
         m_Model = model
         Me.utReorder.HideSelection = False

@@ -259,35 +259,35 @@ Public Class DefaultLayoutTemplate
 
         Using imageOpenFileDialog As New OpenFileDialog
 
-        imageOpenFileDialog.Filter = "Images (*.png;*.jpg;*.bmp)|*.png;*.jpg;*.bmp"
-        imageOpenFileDialog.Multiselect = False
+            imageOpenFileDialog.Filter = "Images (*.png;*.jpg;*.bmp)|*.png;*.jpg;*.bmp"
+            imageOpenFileDialog.Multiselect = False
 
-        If imageOpenFileDialog.ShowDialog = DialogResult.OK Then
-            Try
-                Dim bitmap = ImageTools.GetBitmapFromFile(imageOpenFileDialog.FileName, Width, Height)
+            If imageOpenFileDialog.ShowDialog = DialogResult.OK Then
+                Try
+                    Dim bitmap = ImageTools.GetBitmapFromFile(imageOpenFileDialog.FileName, Width, Height)
 
-                If bitmap IsNot Nothing Then
-                    CalculatePictureBoxWidth(bitmap)
+                    If bitmap IsNot Nothing Then
+                        CalculatePictureBoxWidth(bitmap)
 
-                    pbBannerImage.Image = bitmap
-                    ' The picture box and the model get the same bitmap, then the project is
-                    ' flagged as changed.
-                    LayoutDocument.LayoutTree.Banner.Image = bitmap
-                    m_Application.ProjectManager.Project.NotifyProjectChanged()
-                    m_IsDefaultLogo = False
-                End If
+                        pbBannerImage.Image = bitmap
+                        ' The picture box and the model get the same bitmap, then the project is
+                        ' flagged as changed.
+                        LayoutDocument.LayoutTree.Banner.Image = bitmap
+                        m_Application.ProjectManager.Project.NotifyProjectChanged()
+                        m_IsDefaultLogo = False
+                    End If
 
-            Catch ex As OutOfMemoryException
-                ' GDI+ raises OutOfMemoryException for unreadable or unsupported image files, so
-                ' it is reported here as a bad file.
-                MessageBox.Show(
-                    "The file can not be read. The file might be corrupted or be of an unsupported file format.",
-                    ApplicationInformation.ApplicationName,
-                    MessageBoxButtons.OK, MessageBoxIcon.Error)
-            Catch ex As ArgumentException
-                'Does nothing
-            End Try
-        End If
+                Catch ex As OutOfMemoryException
+                    ' GDI+ raises OutOfMemoryException for unreadable or unsupported image files, so
+                    ' it is reported here as a bad file.
+                    MessageBox.Show(
+                        "The file can not be read. The file might be corrupted or be of an unsupported file format.",
+                        ApplicationInformation.ApplicationName,
+                        MessageBoxButtons.OK, MessageBoxIcon.Error)
+                Catch ex As ArgumentException
+                    'Does nothing
+                End Try
+            End If
         End Using
     End Sub
 

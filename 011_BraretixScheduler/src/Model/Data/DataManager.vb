@@ -245,7 +245,6 @@ Namespace Model.Data
                 If stream.Length > 0 Then
                     Dim data(CInt(stream.Length - 1)) As Byte
                     stream.Read(data, 0, CInt(stream.Length))
-                    stream.Close()
                     Return data
                 Else
                     Return Nothing
@@ -343,17 +342,12 @@ Namespace Model.Data
                 If Not File.Exists(filename) Then
                     Throw New Exception(String.Format("The file {0} does not exist", filename))
                 End If
-                Dim info As New FileInfo(filename)
-                Using stream As FileStream = info.OpenRead()
-                    ' An empty file is ignored. Data is read from the schedules flash offset, so
-                    ' the file must reach past that offset.
-                    If stream.Length > 0 Then
-                        Dim data(CInt(stream.Length - 1)) As Byte
-                        stream.Read(data, 0, CInt(stream.Length))
-                        stream.Close()
-                        LoadSchedules(data, Instance.SchedulerDimension.SchedulesFlashOffset)
-                    End If
-                End Using
+                ' An empty file is ignored. Data is read from the schedules flash offset, so
+                ' the file must reach past that offset.
+                Dim data As Byte() = OpenBinaryFile(filename)
+                If data IsNot Nothing Then
+                    LoadSchedules(data, Instance.SchedulerDimension.SchedulesFlashOffset)
+                End If
             End If
         End Sub
 

@@ -11,7 +11,7 @@ Namespace BcpProtocol.v3
         Private m_Running As Boolean
         Private m_ResponsesToProcess As New Queue(Of Object)
         Private m_CheckThread As Threading.Thread
-        Private m_ResetEvent As New Threading.AutoResetEvent(False)
+        Private m_ResetEvent As Threading.AutoResetEvent
 
         Public ReadOnly Property CommunicationManager As BcpCommunicationManager
             Get

@@ -597,13 +597,13 @@ Public Class LnsDeviceTemplateManager
             Dim info As New ProcessStartInfo
             Using runningProcess As New Process
 
-            info.FileName = lonworksPath
-            info.Arguments = """" & file & """ """ & System.IO.Path.ChangeExtension(file, "xfb") & """"
-            info.WindowStyle = ProcessWindowStyle.Hidden
-            runningProcess.StartInfo = info
-            runningProcess.Start()
-            ' Blocks until the compiler process has ended.
-            runningProcess.WaitForExit()
+                info.FileName = lonworksPath
+                info.Arguments = """" & file & """ """ & System.IO.Path.ChangeExtension(file, "xfb") & """"
+                info.WindowStyle = ProcessWindowStyle.Hidden
+                runningProcess.StartInfo = info
+                runningProcess.Start()
+                ' Blocks until the compiler process has ended.
+                runningProcess.WaitForExit()
             End Using
 
             System.Threading.Thread.Sleep(200)

@@ -93,10 +93,10 @@ Namespace Network.Data.MBus
 
         Private Function IsAlreadyInCollection(ByVal deviceInfo As MBusDeviceInfo) As Boolean
             ' The full unsigned secondary address is compared, with no conversion to Integer.
-            Return Me.Any(Function(anyInfo As MBusDeviceInfo) anyInfo.ManufacturerId = deviceInfo.ManufacturerId AndAlso anyInfo.SecondaryAddress = deviceInfo.SecondaryAddress)
+            Return FindDeviceInfo(deviceInfo.ManufacturerId, deviceInfo.SecondaryAddress) IsNot Nothing
         End Function
 
-        Public Function FindDeviceInfo(ByVal manufacturerId As UShort, ByVal secondaryAddress As Integer) As MBusDeviceInfo
+        Public Function FindDeviceInfo(ByVal manufacturerId As UShort, ByVal secondaryAddress As UInteger) As MBusDeviceInfo
             Return Me.FirstOrDefault(Function(anyInfo As MBusDeviceInfo) anyInfo.ManufacturerId = manufacturerId AndAlso anyInfo.SecondaryAddress = secondaryAddress)
         End Function
 

@@ -137,7 +137,7 @@ Public Class IP2MBusDeviceInfoCollectionJsonReader
                 ' Devices are matched on manufacturer ID plus secondary address. A later entry
                 ' with the same pair replaces the stored one, whether it comes from this document
                 ' or an earlier read. Only the last is kept, and it moves to the end.
-                Dim existingDeviceInfo As IP2MBusDeviceInfo = ObjectToRead.OfType(Of IP2MBusDeviceInfo)().FirstOrDefault(Function(anyInfo) anyInfo.ManufacturerId = deviceInfo.ManufacturerId AndAlso anyInfo.SecondaryAddress = deviceInfo.SecondaryAddress)
+                Dim existingDeviceInfo As IP2MBusDeviceInfo = DirectCast(ObjectToRead.FindDeviceInfo(deviceInfo.ManufacturerId, deviceInfo.SecondaryAddress), IP2MBusDeviceInfo)
                 If existingDeviceInfo IsNot Nothing Then
                     ObjectToRead.Remove(existingDeviceInfo)
                 End If

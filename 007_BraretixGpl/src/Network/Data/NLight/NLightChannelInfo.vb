@@ -21,55 +21,50 @@ Public Class NLightChannelInfo
     Public Property UniqueId As String
 
     Public Sub ReadFromXmlNode(ByVal node As XmlNode)
-        ' One Try covers every field, and fields are set in the order below. A non-numeric
-        ' ChannelNumber stops the read there, and the exception is passed on to the caller
-        ' rather than leaving a half-filled object.
-        Try
-            Dim resourceNode As XmlNode = node.SelectSingleNode("ResourceNumber")
-            Dim hexIdNode As XmlNode = node.SelectSingleNode("HexID")
-            Dim deviceTypeNode As XmlNode = node.SelectSingleNode("DeviceType")
-            Dim labelNode As XmlNode = node.SelectSingleNode("Label")
-            Dim channelNumberNode As XmlNode = node.SelectSingleNode("ChannelNumber")
-            Dim channelTypeNode As XmlNode = node.SelectSingleNode("ChannelType")
-            Dim uniqueIdNode As XmlNode = node.SelectSingleNode("UniqueID")
-            Dim zoneIdNode As XmlNode = node.SelectSingleNode("ZoneID")
+        ' Fields are set in the order below. A non-numeric ChannelNumber stops the read there
+        ' and the exception goes to the caller; fields set before it keep their values.
+        Dim resourceNode As XmlNode = node.SelectSingleNode("ResourceNumber")
+        Dim hexIdNode As XmlNode = node.SelectSingleNode("HexID")
+        Dim deviceTypeNode As XmlNode = node.SelectSingleNode("DeviceType")
+        Dim labelNode As XmlNode = node.SelectSingleNode("Label")
+        Dim channelNumberNode As XmlNode = node.SelectSingleNode("ChannelNumber")
+        Dim channelTypeNode As XmlNode = node.SelectSingleNode("ChannelType")
+        Dim uniqueIdNode As XmlNode = node.SelectSingleNode("UniqueID")
+        Dim zoneIdNode As XmlNode = node.SelectSingleNode("ZoneID")
 
-            If resourceNode IsNot Nothing Then
-                Me.ResourceNumber = CInt(resourceNode.InnerText)
-            End If
+        If resourceNode IsNot Nothing Then
+            Me.ResourceNumber = CInt(resourceNode.InnerText)
+        End If
 
-            If hexIdNode IsNot Nothing Then
-                Me.HexID = hexIdNode.InnerText
-            End If
+        If hexIdNode IsNot Nothing Then
+            Me.HexID = hexIdNode.InnerText
+        End If
 
-            If deviceTypeNode IsNot Nothing Then
-                Me.DeviceType = deviceTypeNode.InnerText
-            End If
+        If deviceTypeNode IsNot Nothing Then
+            Me.DeviceType = deviceTypeNode.InnerText
+        End If
 
-            If labelNode IsNot Nothing Then
-                Me.Label = labelNode.InnerText
-            End If
+        If labelNode IsNot Nothing Then
+            Me.Label = labelNode.InnerText
+        End If
 
-            If channelNumberNode IsNot Nothing Then
-                ' CUInt rejects negative or non-numeric text. That exception ends the read as
-                ' described above.
-                Me.ChannelNumber = CUInt(channelNumberNode.InnerText)
-            End If
+        If channelNumberNode IsNot Nothing Then
+            ' CUInt rejects negative or non-numeric text. That exception ends the read as
+            ' described above.
+            Me.ChannelNumber = CUInt(channelNumberNode.InnerText)
+        End If
 
-            If channelTypeNode IsNot Nothing Then
-                Me.ChannelType = CInt(channelTypeNode.InnerText)
-            End If
+        If channelTypeNode IsNot Nothing Then
+            Me.ChannelType = CInt(channelTypeNode.InnerText)
+        End If
 
-            If uniqueIdNode IsNot Nothing Then
-                Me.UniqueId = uniqueIdNode.InnerText
-            End If
+        If uniqueIdNode IsNot Nothing Then
+            Me.UniqueId = uniqueIdNode.InnerText
+        End If
 
-            If zoneIdNode IsNot Nothing Then
-                Me.ZoneId = zoneIdNode.InnerText
-            End If
-        Catch ex As Exception
-            Throw
-        End Try
+        If zoneIdNode IsNot Nothing Then
+            Me.ZoneId = zoneIdNode.InnerText
+        End If
     End Sub
 
 #Region "Type/Mode/Gateway"

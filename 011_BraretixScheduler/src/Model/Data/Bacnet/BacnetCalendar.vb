@@ -78,10 +78,7 @@ Namespace Model.Data.Bacnet
                 Dim arraywithnull As Byte() = Array.GetArrayInitializedByValue(Of Byte)(NameLength, 0)
 
                 Dim namebytes As Byte() = Encoding.UTF8.GetBytes(Name)
-                Dim copylength As Integer = Math.Min(namebytes.Length, NameLength)
-                While copylength > 0 AndAlso copylength < namebytes.Length AndAlso (namebytes(copylength) And &HC0) = &H80
-                    copylength -= 1
-                End While
+                Dim copylength As Integer = Tool.Convert.GetUtf8CutLength(namebytes, NameLength)
                 System.Array.Copy(namebytes, 0, arraywithnull, 0, copylength)
 
                 System.Array.Copy(arraywithnull, 0, value, offset + offsetname, arraywithnull.Length)

@@ -106,10 +106,7 @@ Namespace Model.Data.Bacnet
                 buffer = Array.GetArrayInitializedByValue(Of Byte)(NameLength, 0)
                 ' Copy the name: at most 32 bytes, ending on a whole character.
                 Dim nameBytes() As Byte = System.Text.Encoding.UTF8.GetBytes(Name)
-                Dim copyLength As Integer = System.Math.Min(nameBytes.Length, NameLength)
-                While copyLength > 0 AndAlso copyLength < nameBytes.Length AndAlso (nameBytes(copyLength) And &HC0) = &H80
-                    copyLength -= 1
-                End While
+                Dim copyLength As Integer = Tool.Convert.GetUtf8CutLength(nameBytes, NameLength)
                 System.Array.Copy(nameBytes, 0, buffer, 0, copyLength)
                 System.Array.Copy(buffer, 0, value, offset + nameOffset, buffer.Length)
 

@@ -146,10 +146,7 @@ Public Class BacnetIPCalendar
             ' kept. A shorter name is zero-padded.
             Dim temp As String = Name.Substring(0, Math.Min(NameLength, Name.Length))
             Dim nameBytes As Byte() = Encoding.UTF8.GetBytes(temp)
-            Dim copyLength As Integer = Math.Min(nameBytes.Length, NameLength)
-            While copyLength > 0 AndAlso copyLength < nameBytes.Length AndAlso (nameBytes(copyLength) And &HC0) = &H80
-                copyLength -= 1
-            End While
+            Dim copyLength As Integer = Tool.Convert.GetUtf8CutLength(nameBytes, NameLength)
             Array.Copy(nameBytes, 0, arrayBuffer, 0, copyLength)
             Array.Copy(arrayBuffer, 0, value, offset + nameOffset, arrayBuffer.Length)
             ' Flag 1 tells ReadData to read the stored name back.

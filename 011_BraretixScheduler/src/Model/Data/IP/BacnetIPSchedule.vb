@@ -183,10 +183,7 @@ Namespace Model.Data.IP
             Dim nameBytes As Byte() = Array.GetArrayInitializedByValue(Of Byte)(NameLength, 0)
 
             ' The cut ends on a whole character.
-            Dim copyLength As Integer = Math.Min(tempNameBytes.Length, NameLength)
-            While copyLength > 0 AndAlso copyLength < tempNameBytes.Length AndAlso (tempNameBytes(copyLength) And &HC0) = &H80
-                copyLength -= 1
-            End While
+            Dim copyLength As Integer = Tool.Convert.GetUtf8CutLength(tempNameBytes, NameLength)
             System.Array.Copy(tempNameBytes, 0, nameBytes, 0, copyLength)
 
             ' Writes the name

@@ -116,54 +116,54 @@ Namespace Model.Configuration.IP.EnOcean
             Try
                 ' Only one learn run at a time. A call while a run is active does nothing.
                 SyncLock m_LearnLock
-                If m_LearnProcessCancellationTokenSource Is Nothing Then
-                    m_LearnProcessCancellationTokenSource = New Threading.CancellationTokenSource
-                    ' The surrounding Try only covers scheduling. Worker exceptions are not caught
-                    ' there, and the continuation runs whether the worker completed, faulted or
-                    ' was canceled.
-                    Threading.Tasks.Task.Run(Sub() LearnWorker(m_LearnProcessCancellationTokenSource.Token),
-                                                m_LearnProcessCancellationTokenSource.Token) _
-                        .ContinueWith(Sub()
-                                          Logger.Debug("StartLearnMode (done)")
-                                          Dim keepLearning As Boolean
-                                          SyncLock m_LearnLock
-                                              ' The cancel state is read before Dispose, because Token
-                                              ' on a disposed source throws ObjectDisposedException.
-                                              Dim token = m_LearnProcessCancellationTokenSource.Token
-                                              Dim wasCanceled = token.IsCancellationRequested
+                    If m_LearnProcessCancellationTokenSource Is Nothing Then
+                        m_LearnProcessCancellationTokenSource = New Threading.CancellationTokenSource
+                        ' The surrounding Try only covers scheduling. Worker exceptions are not caught
+                        ' there, and the continuation runs whether the worker completed, faulted or
+                        ' was canceled.
+                        Threading.Tasks.Task.Run(Sub() LearnWorker(m_LearnProcessCancellationTokenSource.Token),
+                                                    m_LearnProcessCancellationTokenSource.Token) _
+                            .ContinueWith(Sub()
+                                              Logger.Debug("StartLearnMode (done)")
+                                              Dim keepLearning As Boolean
+                                              SyncLock m_LearnLock
+                                                  ' The cancel state is read before Dispose, because Token
+                                                  ' on a disposed source throws ObjectDisposedException.
+                                                  Dim token = m_LearnProcessCancellationTokenSource.Token
+                                                  Dim wasCanceled = token.IsCancellationRequested
 
-                                              m_LearnProcessCancellationTokenSource.Dispose()
-                                              ' Clearing the field lets the restart below create a
-                                              ' fresh source. The lock keeps StopLearnMode waiting until then.
-                                              m_LearnProcessCancellationTokenSource = Nothing
+                                                  m_LearnProcessCancellationTokenSource.Dispose()
+                                                  ' Clearing the field lets the restart below create a
+                                                  ' fresh source. The lock keeps StopLearnMode waiting until then.
+                                                  m_LearnProcessCancellationTokenSource = Nothing
 
-                                              ' Learning repeats until a non-default id is read, an
-                                              ' error message is set, or StopLearnMode cancels.
-                                              keepLearning = Not wasCanceled AndAlso String.Equals(DefaultDeviceId, m_DeviceId) AndAlso String.IsNullOrEmpty(m_ErrorMessage)
-                                              If keepLearning Then
-                                                  'keep learning
-                                                  StartLearnMode()
+                                                  ' Learning repeats until a non-default id is read, an
+                                                  ' error message is set, or StopLearnMode cancels.
+                                                  keepLearning = Not wasCanceled AndAlso String.Equals(DefaultDeviceId, m_DeviceId) AndAlso String.IsNullOrEmpty(m_ErrorMessage)
+                                                  If keepLearning Then
+                                                      'keep learning
+                                                      StartLearnMode()
+                                                  End If
+                                              End SyncLock
+
+                                              If Not keepLearning Then
+                                                  Dim action As Action = Sub()
+                                                                             Logger.Trace("Raising LearnedDataReceived")
+                                                                             RaiseEvent LearnedDataReceived(Me, EventArgs.Empty)
+                                                                         End Sub
+
+                                                  If m_SynchronizationObject IsNot Nothing Then
+                                                      ' Invoke marshals the event to the synchronization
+                                                      ' object's thread and blocks until the handlers
+                                                      ' return.
+                                                      m_SynchronizationObject.Invoke(action, Nothing)
+                                                  Else
+                                                      action()
+                                                  End If
                                               End If
-                                          End SyncLock
 
-                                          If Not keepLearning Then
-                                              Dim action As Action = Sub()
-                                                                         Logger.Trace("Raising LearnedDataReceived")
-                                                                         RaiseEvent LearnedDataReceived(Me, EventArgs.Empty)
-                                                                     End Sub
-
-                                              If m_SynchronizationObject IsNot Nothing Then
-                                                  ' Invoke marshals the event to the synchronization
-                                                  ' object's thread and blocks until the handlers
-                                                  ' return.
-                                                  m_SynchronizationObject.Invoke(action, Nothing)
-                                              Else
-                                                  action()
-                                              End If
-                                          End If
-
-                                      End Sub)
-                End If
+                                          End Sub)
+                    End If
                 End SyncLock
             Catch ex As Exception
                 ErrorManager.LogError(ex,
