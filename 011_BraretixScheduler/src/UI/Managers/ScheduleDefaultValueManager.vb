@@ -164,9 +164,9 @@ Namespace UI.Managers
         ''' for a non-Null type.
         ''' </summary>
         Private Sub LoadTypeData()
+            If Me.Schedule Is Nothing OrElse Me.Schedule.Type Is Nothing Then Return
             Manual = True
 
-            If Me.Schedule Is Nothing OrElse Me.Schedule.Type Is Nothing Then Return
             Dim scheduleTypeUI As ScheduleType = Tool.Convert.GetScheduleTypeByType(Me.Schedule.Type)
 
             ' A stored type that no longer matches Schedule.Type is corrected. Null is kept,
@@ -337,6 +337,7 @@ Namespace UI.Managers
                     ScheduleDefaultValueChanged(e)
                     Exit Sub
                 Case "DefaultValueChanged"
+                    If Me.Schedule Is Nothing Then Exit Sub
                     ComboBoxDefaultValueChanged(e)
                     RaiseEvent PropertyChanged(Me, e)
                     Exit Sub
