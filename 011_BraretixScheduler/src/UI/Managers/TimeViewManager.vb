@@ -223,7 +223,8 @@ Namespace UI.Managers
             Dim result As ItemStats = ItemStats.NoError
             ' An empty list is flagged SpecialDayNoEvent, and the checks below still run and add
             ' their flags.
-            If items Is Nothing OrElse items.Count = 0 Then result = ItemStats.SpecialDayNoEvent
+            If items Is Nothing Then Return ItemStats.SpecialDayNoEvent
+            If items.Count = 0 Then result = ItemStats.SpecialDayNoEvent
 
             result = result Or IIf(SchedulerApplication.GetEventNumber(items) > MaxLimitNumberOfColumnItems, ItemStats.NotInLimitRange, ItemStats.NoError)
             For i = 0 To items.Count - 1
