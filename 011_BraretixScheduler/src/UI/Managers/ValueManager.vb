@@ -196,7 +196,10 @@ Namespace UI.Managers
             Manual = True
             ComboBoxValue.Items.Clear()
 
-            If Schedule Is Nothing OrElse Schedule.Type Is Nothing Then Return
+            If Schedule Is Nothing OrElse Schedule.Type Is Nothing Then
+                Manual = f
+                Return
+            End If
 
             Dim scheduleType As ScheduleType = Tool.Convert.GetScheduleTypeByType(Schedule.Type)
             ' A stored default of another type is converted to the schedule type before clamping.
@@ -241,6 +244,7 @@ Namespace UI.Managers
                 If disposing Then
                     RemoveHandlers()
                     Tool.RunTime.Dispose(ComboBoxValue)
+                    m_TextBox.Dispose()
                 End If
             End If
             ' Disposed is set even when disposing is False, so a later Dispose(True) no longer
@@ -288,7 +292,6 @@ Namespace UI.Managers
         Private Sub TreatKeyDownEvent(e As KeyEventArgs)
             ' The agent sees a TextBox with the same text and selection as the combo box.
             m_TextBox.Text = ComboBoxValue.Text
-            m_TextBox.SelectedText = ComboBoxValue.SelectedText
             m_TextBox.SelectionStart = ComboBoxValue.SelectionStart
             m_TextBox.SelectionLength = ComboBoxValue.SelectionLength
             Tool.RunTime.EventAgents(0)(Application.ScheduleManager.Schedule.EventAgentKey).KeyDownEvent(m_TextBox, e)
@@ -309,7 +312,7 @@ Namespace UI.Managers
                 Return False
             ElseIf Schedule.Type.IsEnum Then
                 Return False
-            ElseIf Not IsNumericValueValid(Tool.Convert.ToSingle(ComboBoxValue.Text), correctedvalue) Then
+            ElseIf Not IsNumericValueValid(Tool.Convert.ToDouble(Tool.Convert.ToLocalDecimalExpression(ComboBoxValue.Text)), correctedvalue) Then
                 AddNumericItem(correctedvalue.ToString)
             End If
 
@@ -354,7 +357,7 @@ Namespace UI.Managers
             Return False
         End Function
         Private Sub ComboBoxValueTextChanged(ByVal sender As Object, ByVal e As EventArgs)
-            Manual = False
+            If Manual Then Return
             If IsValidTextReady(ComboBoxValue.Text) Then
                 Manual = True
                 Try
@@ -423,7 +426,7 @@ Namespace UI.Managers
                 Return CDbl(0)
             End If
 
-            Return Tool.Convert.ToSingle(ComboBoxValue.Text)
+            Return Tool.Convert.ToValue(ComboBoxValue.Text, Schedule.Type)
         End Function
 
         Private Sub UpdateValue()
@@ -434,11 +437,15 @@ Namespace UI.Managers
                 ' Enumeration values are stored through selection, not here.
                 If Not Schedule.Type.IsEnum Then
                     Manual = True
-                    Schedule.DefaultValue = System.Convert.ChangeType(newValue, Schedule.Type)
-                    ' Adds the typed value to the list only once.
-                    If Not IsValueIncluded(newValue, ComboBoxValue) Then
-                        AddNumericItem(newValue)
-                    End If
+                    Try
+                        Schedule.DefaultValue = System.Convert.ChangeType(newValue, Schedule.Type)
+                        ' Adds the typed value to the list only once.
+                        If Not IsValueIncluded(newValue, ComboBoxValue) Then
+                            AddNumericItem(newValue)
+                        End If
+                    Catch ex As Exception
+                        Logger.Error("An error occurred while saving event value:", ex)
+                    End Try
                     Manual = False
                 End If
             End If
