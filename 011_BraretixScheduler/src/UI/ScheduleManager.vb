@@ -174,9 +174,12 @@ Namespace UI
           ' Handlers are detached before the managers are disposed, so no event reaches a disposed
           ' manager.
           RemoveHandlers()
+          If Me.Schedule IsNot Nothing Then
+            RemoveHandler Me.Schedule.PropertyChanged, AddressOf SchedulePropertyChanged
+          End If
           RunTime.Dispose(TableEventEditorManager)
           RunTime.Dispose(MonthViewManager)
-          RunTime.Dispose(TableEventEditorManager)
+          RunTime.Dispose(ScheduleDefaultValueManager)
           RunTime.Dispose(ScheduleEffectiveDateRangeManager)
           RunTime.Dispose(ListViewManager)
           RunTime.Dispose(WeekViewManager)
