@@ -171,8 +171,8 @@ Public Class Binding
             Target.SetBinding(Nothing, False)
         End If
         Source.RemoveBinding(Me)
-        EvaluateIsInSync()
         m_IsBound = False
+        EvaluateIsInSync()
     End Sub
 
     Protected Overridable Sub RegisterHandlers()
