@@ -160,7 +160,10 @@ Public MustInherit Class BindingManager
             If _sourceBindingTarget Is target Then
                 Return True
             Else
-                _sourceBindingTarget = TryCast(_sourceBindingTarget.Binding, IBindingTarget)
+                If _sourceBindingTarget.Binding Is Nothing Then
+                    Return False
+                End If
+                _sourceBindingTarget = TryCast(_sourceBindingTarget.Binding.Source, IBindingTarget)
             End If
         End While
 
