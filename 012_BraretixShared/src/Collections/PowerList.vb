@@ -203,12 +203,13 @@ Namespace Collections
 
 			Me.m_Elements.Insert(index, value)
 
-			' If an Inserted handler throws, the value is taken out again through Remove, which
-			' raises the remove events, and then the exception is rethrown.
+			' If an Inserted handler throws, the value is taken out again at its index, Removed
+			' is raised, and then the exception is rethrown.
 			Try
 				Me.OnInserted(index, value)
 			Catch ex As Exception
-				Me.Remove(value)
+				Me.m_Elements.RemoveAt(index)
+				Me.OnRemoved(index, value)
 				Throw
 			End Try
 
@@ -250,14 +251,22 @@ Namespace Collections
 			' Walks from the last index down so that indexes still to be visited are not shifted
 			' by earlier removals.
 			For i As Integer = index + count - 1 To index Step -1
-				Me.Remove(Me.m_Elements(i))
+				Me.RemoveAt(i)
 			Next
 
 		End Sub
 
 		Public Sub RemoveAt(ByVal index As Integer) Implements IList(Of T).RemoveAt
 
-			Me.Remove(Me.m_Elements(index))
+			Dim value As T = Me.m_Elements(index)
+
+			If Not Me.OnRemoving(index, value) Then
+				Exit Sub
+			End If
+
+			Me.m_Elements.RemoveAt(index)
+
+			Me.OnRemoved(index, value)
 
 		End Sub
 
@@ -448,20 +457,21 @@ Namespace Collections
 				Me.m_Elements = New List(Of T)
 			End If
 
+			Me.m_AllowNullValues = info.GetBoolean("AN")
+
 			Dim count As Integer = info.GetInt32("Cnt")
 
 			If count > 0 Then
 
 				Dim arr As Array = DirectCast(info.GetValue("Items", GetType(T())), Array)
 
-				' Items go through Insert before the flags below are restored. The null and
-				' duplicate checks therefore use the field values current at this point, and the
-				' insert events fire.
+				' Items go through Insert after the null flag is restored but before the flags
+				' below. The duplicate and null-throwing checks therefore use the field values
+				' current at this point, and the insert events fire.
 				Me.AddRange(DirectCast(arr, IEnumerable(Of T)))
 
 			End If
 
-			Me.m_AllowNullValues = info.GetBoolean("AN")
 			Me.m_AllowMultipleInstances = info.GetBoolean("AMI")
 			Me.m_ThrowExceptionOnNullValues = info.GetBoolean("TNV")
 
@@ -614,7 +624,13 @@ Namespace Collections
 
 			VerifyValueType(value)
 
+			Dim oldCount As Integer = Me.Count
+
 			Me.Add(CType(value, T))
+
+			If Me.Count = oldCount Then
+				Return -1
+			End If
 
 			Return Me.Count - 1
 
