@@ -259,9 +259,14 @@ Namespace Collections
         End Sub
 
         Public Sub InsertRange(index As Integer, items As IEnumerable(Of T))
-            For Each item As T In items
-                Insert(index, item)
-            Next
+            SyncLock SyncRoot
+                For Each item As T In items
+                    Dim count As Integer = m_Origin.Count
+                    Insert(index, item)
+                    ' A rejected or cancelled item takes no place, so the next one keeps the index.
+                    If m_Origin.Count > count Then index += 1
+                Next
+            End SyncLock
         End Sub
 
         Public Overridable Function Contains(item As T) As Boolean Implements ICollection(Of T).Contains
