@@ -22,7 +22,7 @@ Namespace ComponentModel
 
         Public Function CanBrowse(onObject As Object) As Boolean
             ' Lookup is by name only. A missing method or a non-Boolean return hides the member.
-            Dim mi = onObject.GetType.GetMethod(m_CallBackMethodName, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public)
+            Dim mi = onObject.GetType.GetMethod(m_CallBackMethodName, BindingFlags.Instance Or BindingFlags.Static Or BindingFlags.NonPublic Or BindingFlags.Public)
             If mi Is Nothing Then Return False
             If Not mi.ReturnType Is GetType(Boolean) Then Return False
             Dim res As Boolean
