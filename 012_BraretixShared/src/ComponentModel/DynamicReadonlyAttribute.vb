@@ -21,7 +21,7 @@ Namespace ComponentModel
         End Sub
 
         Public Function IsReadOnly(onObject As Object) As Boolean
-            Dim mi = onObject.GetType.GetMethod(m_IsReadOnlyMethodName, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public)
+            Dim mi = onObject.GetType.GetMethod(m_IsReadOnlyMethodName, BindingFlags.Instance Or BindingFlags.Static Or BindingFlags.NonPublic Or BindingFlags.Public)
             ' A missing method or a non-Boolean return means editable, not read-only.
             If mi Is Nothing Then Return False
             If Not mi.ReturnType Is GetType(Boolean) Then Return False
