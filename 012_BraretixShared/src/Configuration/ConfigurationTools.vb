@@ -97,9 +97,8 @@ Namespace Configuration
     End Function
 
     Private Shared Function GetExeConfigFilename() As String
-      ' Argument 0 is the program path as it was launched. For example, "Tool.exe" gives
-      ' "Tool.exe.config".
-      Return System.Environment.GetCommandLineArgs(0) & ".config"
+      ' The runtime reports the full path of the application .config file.
+      Return AppDomain.CurrentDomain.SetupInformation.ConfigurationFile
     End Function
 
 #Region "Functions for Retrieving the the Path of user.config  in XP  and Windows7 systems"
@@ -198,7 +197,7 @@ Namespace Configuration
           group = GetSectionGroup(group, tokens(i), autoCreate)
           ' This is only reached when autoCreate is False and a group is absent.
           If group Is Nothing Then
-            Exit For
+            Return Nothing
           End If
         Next i
 
@@ -284,9 +283,10 @@ Namespace Configuration
         Catch ex As System.Configuration.ConfigurationErrorsException
           ' Maybe the configuration has changed in the meantime, so simply reload it.
           _ApplicationConfiguration = Nothing
+          Throw
         Finally
-          ' The watchers are re-enabled even when the save failed. Exceptions other than
-          ' ConfigurationErrorsException still go to the caller.
+          ' The watchers are re-enabled even when the save failed. Exceptions still go to the
+          ' caller.
           If _UserFileWatcher IsNot Nothing Then
             _UserFileWatcher.EnableRaisingEvents = True
           End If
@@ -449,9 +449,8 @@ Namespace Configuration
           _UserFileWatcher = New System.IO.FileSystemWatcher(fileWatchDir, "User.config")
           _UserFileWatcher.EnableRaisingEvents = True
 
-          ' The default NotifyFilter includes LastWrite, so this is redundant, but it
-          ' shows which types of file system activity that we handle.
-          _UserFileWatcher.NotifyFilter = IO.NotifyFilters.LastWrite
+          ' LastWrite covers changes, and FileName covers the file being created or deleted.
+          _UserFileWatcher.NotifyFilter = IO.NotifyFilters.LastWrite Or IO.NotifyFilters.FileName
         Catch ex As Exception
           ' A failure only leaves the watcher Nothing, so the file is simply not watched.
           _Log.Log(NLog.LogLevel.Info, "Unable to create the FileSystemWatcher in the directory " & fileWatchDir, ex)
@@ -481,9 +480,11 @@ Namespace Configuration
       System.Threading.Thread.Sleep(500)
       ' Dropping the cache forces a reopen from disk, so unsaved changes held in the previous
       ' object are discarded.
-      _ApplicationConfiguration = Nothing
-      _ApplicationConfiguration = GetApplicationConfiguration()
-      _Log.Log(NLog.LogLevel.Trace, String.Format("Detected configuration file change ({0}). Reloading...", _ApplicationConfiguration.FilePath))
+      SyncLock _ConfigurationLock
+        _ApplicationConfiguration = Nothing
+        _ApplicationConfiguration = GetApplicationConfiguration()
+        _Log.Log(NLog.LogLevel.Trace, String.Format("Detected configuration file change ({0}). Reloading...", _ApplicationConfiguration.FilePath))
+      End SyncLock
     End Sub
 
 #End Region
