@@ -14,7 +14,7 @@ Namespace Encryption
         Private Const BitsInHash As Integer = 16
         Private Const ByteMask As UShort = 255US
         Public Const CittPolynomial As UShort = &H1021US
-        Public Const XModemPolynomial As UShort = &H8408US
+        Public Const XModemPolynomial As UShort = &H1021US
         Public Const ArcPolynomial As UShort = &H8005US
 
         Private ReadOnly m_InitialHash As UShort
@@ -28,13 +28,13 @@ Namespace Encryption
 
         Public ReadOnly Property InitialHash() As Short
             Get
-                Return CShort(m_InitialHash)
+                Return BitConverter.ToInt16(BitConverter.GetBytes(m_InitialHash), 0)
             End Get
         End Property
 
         Public ReadOnly Property Polynomial() As Short
             Get
-                Return CShort(m_Polynomial)
+                Return BitConverter.ToInt16(BitConverter.GetBytes(m_Polynomial), 0)
             End Get
         End Property
 
