@@ -14,7 +14,7 @@ Namespace Encryption
         Private Const BitsInHash As Integer = 32
         Private Const ByteMask As UInteger = 255UI
         Public Const EthernetPolynomial As UInteger = &H4C11DB7UI
-        Public Const PngPolynomial As UInteger = &HEDB88320UI
+        Public Const PngPolynomial As UInteger = &H4C11DB7UI
 
         Private ReadOnly m_InitialHash As UInteger
         Private ReadOnly m_XorOut As UInteger
