@@ -53,6 +53,8 @@ Namespace FileModification
                 ElseIf files.Length > 0 Then
                     m_FileText = File.ReadAllText(files(0))
                     m_MainZippedFilename = files(0)
+                Else
+                    Directory.Delete(m_ZipTemporaryFolder, True)
                 End If
             Else
                 m_FileText = File.ReadAllText(filename)
