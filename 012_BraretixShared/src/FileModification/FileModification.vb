@@ -105,7 +105,7 @@ Namespace FileModification
                     Exit Sub
                 End If
 
-                If TypeOf node Is XmlText = False Then
+                If TypeOf node Is XmlText = False AndAlso TypeOf node Is XmlAttribute = False Then
                     ' An element is edited through its first direct text child. An element with no
                     ' text child is left unchanged.
                     node = node.SelectSingleNode("text()")
