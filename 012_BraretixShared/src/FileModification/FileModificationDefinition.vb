@@ -130,7 +130,7 @@ Namespace FileModification
 			'	We need to read every group of variable before _
 			'	we can process them. Else, the variable expansion _
 			'	in query might not work
-			ProcessRegexModificationsAndVariables(file)
+			Dim needRegexSave As Boolean = ProcessRegexModificationsAndVariables(file)
 			'*/ Please don't
 
 
@@ -151,7 +151,10 @@ Namespace FileModification
 			Next
 
 			If needXmlSave Then
+				' The XPath pass loads the regex-edited text, so its save keeps those edits too.
 				ProcessXPathModificationsAndVariables(file)
+			ElseIf needRegexSave Then
+				file.SaveFile()
 			End If
 
 			If Not String.IsNullOrEmpty(FilenameReplacePattern) Then
@@ -175,9 +178,9 @@ Namespace FileModification
 
 		''' <summary>
 		''' Process the regex modifications to perform on the file and
-		''' caches the regex variables
+		''' caches the regex variables. Returns True when a modification ran, so the file needs saving.
 		''' </summary>
-		Private Sub ProcessRegexModificationsAndVariables(file As FileInfo)
+		Private Function ProcessRegexModificationsAndVariables(file As FileInfo) As Boolean
 
 			' Cache the variable value
 			For Each variable As ReplacementVariableInfo In Variables
@@ -198,8 +201,10 @@ Namespace FileModification
 				End If
 			Next
 
+			Return needXmlSave
 
-		End Sub
+
+		End Function
 
 
 		''' <summary>
