@@ -97,10 +97,10 @@ Namespace Json
          writer.WriteLine(" J S O N   C O M P A R I S O N   R E S U L T S")
          writer.WriteLine("-----------------------------------------------")
          writer.WriteLine("actual: ")
-         writer.WriteLine(actualRoot.ToString())
+         writer.WriteLine(actualRoot?.ToString())
          writer.WriteLine("-----------------------------------------------")
          writer.WriteLine("expected: ")
-         writer.WriteLine(expectedRoot.ToString())
+         writer.WriteLine(expectedRoot?.ToString())
          writer.WriteLine("-----------------------------------------------")
          writer.WriteLine("diffs:")
       End Sub
@@ -149,6 +149,10 @@ Namespace Json
                For Each innerDiff In diff.InnerDiffs
                   WriteDiffTree(writer, innerDiff)
                Next
+
+               If diff.InnerDiffs.Count = 0 Then
+                  writer.WriteLine($"// {If(diff.DiffType = JsonDiffType.KeyedCollectionItemMismatch, "element", "property")} mismatch")
+               End If
 
             Case JsonDiffType.ArrayMismatch
                If diff.InnerDiffs.Count <> 0 Then
