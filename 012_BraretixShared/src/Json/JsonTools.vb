@@ -207,6 +207,9 @@ Namespace Json
       ' A JObject that ends the path is reported as its parent container.
       If TypeOf (currentNode) Is JObject And currentNode.Parent IsNot Nothing Then
         Return currentNode.Parent
+      ElseIf (TypeOf (currentNode) Is JValue OrElse TypeOf (currentNode) Is JArray) AndAlso TypeOf (currentNode.Parent) Is JProperty Then
+        ' A scalar or array value that ends the path is reported as the property holding it.
+        Return currentNode.Parent
       Else
         Return currentNode
       End If
