@@ -395,6 +395,7 @@ Namespace Net
                     End If
                 End If
                 Me.SignalEvent(TransferEventType.TransferError, New TransferErrorEventArgs(ex, info))
+                If Me.m_IsAsynchronous Then Me.m_WaitHandle.Set()
 
             End Try
 
@@ -426,9 +427,10 @@ Namespace Net
                     Me.CancelTransfer()
                 End If
 
-                If Me.m_IsAsynchronous = False Then Throw
+                If Me.m_IsAsynchronous = False AndAlso Not Me.m_ContinueTranferOnError Then Throw
 
                 Me.SignalEvent(TransferEventType.TransferError, New TransferErrorEventArgs(ex, info))
+                If Me.m_IsAsynchronous Then Me.m_WaitHandle.Set()
 
             End Try
 
@@ -450,7 +452,7 @@ Namespace Net
             Dim path As String = fromUri.AbsolutePath
 
             path = path.Trim("/"c)
-            path = path.Substring(0, path.LastIndexOf("/"))
+            path = path.Substring(0, Math.Max(0, path.LastIndexOf("/")))
 
             Dim folders As String() = path.Split({"/"c}, StringSplitOptions.RemoveEmptyEntries)
             Dim root As String = String.Empty
@@ -490,6 +492,7 @@ Namespace Net
                     folderRequest.Method = "MKD"
                     folderRequest.Credentials = Me.m_Client.Credentials
                     Dim folderResponse As FtpWebResponse = CType(folderRequest.GetResponse(), FtpWebResponse)
+                    folderResponse.Close()
                 ElseIf i < folders.Length Then
                     ' If the folder is already present, list it
                     elements = WebManager.ListFtpFolder(fullUri, CType(Me.m_Client.Credentials, NetworkCredential))
@@ -564,7 +567,9 @@ Namespace Net
             Dim dt As DateTime
 
             Try
-                If match.Groups("Timestamp").Success Then
+                If match.Groups("Timestamp").Success AndAlso Not match.Groups("Day").Success Then
+                    dt = DateTime.ParseExact(match.Groups("Timestamp").Value, New String() {"MMM d yyyy", "MMM d H:mm"}, System.Globalization.CultureInfo.InvariantCulture, System.Globalization.DateTimeStyles.AllowWhiteSpaces)
+                ElseIf match.Groups("Timestamp").Success Then
                     Dim hour As Integer, minute As Integer
                     Dim year As Integer = Date.Now.Year
                     Dim day As Integer = CInt(match.Groups("Day").Value)
