@@ -51,6 +51,7 @@ Namespace ObjectRead
           If m_StrictResolution <> value Then
             m_StrictResolution = value
             ' These lists were built with the old inherit flag and would no longer match.
+            m_CachedObjectReaderAssociations.Clear()
             m_CachedObjectReaderTypes.Clear()
             m_CachedResolvedObjectReaderTypes.Clear()
           End If
@@ -171,11 +172,11 @@ Namespace ObjectRead
       If Not GetType(ObjectReader).IsAssignableFrom(readerType) Then Throw New InvalidOperationException(String.Format("{0} does not inherit from {1}.", readerType.FullName, "ObjectReader"))
 
       SyncLock m_RegisteredObjectReaders
-        ' Only cached results keyed by this exact object type are dropped; the next lookup
-        ' rebuilds them.
-        m_CachedObjectReaderAssociations.Remove(objectType)
-        m_CachedObjectReaderTypes.Remove(objectType)
-        m_CachedResolvedObjectReaderTypes.Remove(objectType)
+        ' All cached results are dropped, since derived types may inherit this registration; the
+        ' next lookup rebuilds them.
+        m_CachedObjectReaderAssociations.Clear()
+        m_CachedObjectReaderTypes.Clear()
+        m_CachedResolvedObjectReaderTypes.Clear()
         m_RegisteredObjectReaders.Add(New RuntimeTypeAssociation(objectType, readerType))
       End SyncLock
     End Sub
