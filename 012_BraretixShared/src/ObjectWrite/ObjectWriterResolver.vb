@@ -63,6 +63,7 @@ Namespace ObjectWrite
                     If m_StrictResolution <> value Then
                         m_StrictResolution = value
 
+                        m_CachedObjectWriterAssociations.Clear()
                         m_CachedObjectWriterTypes.Clear()
                         m_CachedResolvedObjectWriterTypes.Clear()
                     End If
@@ -223,13 +224,13 @@ Namespace ObjectWrite
                 Throw New InvalidOperationException(String.Format("{0} does not inherit from {1}.", writerType.FullName, GetType(ObjectWriter).Name))
             End If
 
-            ' Only this object type's cache entries are dropped, under the same lock as the
-            ' change, so its next resolution merges the new registration.
+            ' All cache entries are dropped, under the same lock as the change, since derived
+            ' types may also resolve through this registration.
             SyncLock m_RegisteredObjectWriters
                 ' Clear the cached object writers if any.
-                m_CachedObjectWriterAssociations.Remove(objectType)
-                m_CachedObjectWriterTypes.Remove(objectType)
-                m_CachedResolvedObjectWriterTypes.Remove(objectType)
+                m_CachedObjectWriterAssociations.Clear()
+                m_CachedObjectWriterTypes.Clear()
+                m_CachedResolvedObjectWriterTypes.Clear()
 
                 m_RegisteredObjectWriters.Add(New RuntimeTypeAssociation(objectType, writerType))
             End SyncLock
@@ -251,9 +252,9 @@ Namespace ObjectWrite
 
             SyncLock m_RegisteredObjectWriters
                 ' Clear the cached object writers if any.
-                m_CachedObjectWriterAssociations.Remove(objectType)
-                m_CachedObjectWriterTypes.Remove(objectType)
-                m_CachedResolvedObjectWriterTypes.Remove(objectType)
+                m_CachedObjectWriterAssociations.Clear()
+                m_CachedObjectWriterTypes.Clear()
+                m_CachedResolvedObjectWriterTypes.Clear()
 
                 ' The caches are cleared even when no matching registration was found and False is
                 ' returned.
@@ -320,7 +321,7 @@ Namespace ObjectWrite
             Dim resolvedObjectWriterType As Type = GetWriterType(Of T)(objectType)
 
             If resolvedObjectWriterType Is Nothing Then
-                Throw New InvalidOperationException(String.Format("{0} does not have a writer of type {1}.", objectType.FullName, NameOf(T)))
+                Throw New InvalidOperationException(String.Format("{0} does not have a writer of type {1}.", objectType.FullName, GetType(T).Name))
             End If
 
             ' The writer type needs a public parameterless constructor. The writer is bound to
@@ -340,7 +341,7 @@ Namespace ObjectWrite
 
                     If Not m_CachedObjectWriterAssociations.TryGetValue(objectType, cachedAssociationCollection) Then
                         ' Registered writers are merged with the attribute-declared ones once. The
-                        ' result is cached until a registration for this object type changes.
+                        ' result is cached until a registration or the strictness changes.
                         cachedAssociationCollection = RuntimeTypeAssociationCollection.Merge(m_RegisteredObjectWriters, GetDefaultObjectWritersAsRegisteredObjectWriters(objectType))
 
                         m_CachedObjectWriterAssociations.Add(objectType, cachedAssociationCollection)
