@@ -58,13 +58,14 @@ Namespace ObjectWrite.Xml
 
     Private Function GetRootNodeName() As String
       ' Name order: constructor value, then XmlElementNameAttribute on the runtime collection
-      ' type, then the runtime type name. For a List(Of Integer) the last one gives "List`1".
+      ' type, then the runtime type name, encoded as an XML name. For a List(Of Integer) the last
+      ' one gives "List_x0060_1".
       If (Not String.IsNullOrEmpty(Me.RootNodeName)) Then
         Return Me.RootNodeName
       ElseIf (Me.ObjectToWrite.GetType.IsDefined(GetType(XmlElementNameAttribute), True)) Then
         Return DirectCast(Me.ObjectToWrite.GetType.GetCustomAttributes(GetType(XmlElementNameAttribute), True)(0), XmlElementNameAttribute).Name
       Else
-        Return Me.ObjectToWrite.GetType().Name
+        Return XmlConvert.EncodeLocalName(Me.ObjectToWrite.GetType().Name)
       End If
     End Function
 
@@ -184,7 +185,7 @@ Namespace ObjectWrite.Xml
       ' Nothing is accepted; only a non-Nothing type has to derive from ObjectXmlWriter.
       If (readerType IsNot Nothing) Then
         If (Not GetType(ObjectXmlWriter).IsAssignableFrom(readerType)) Then
-          Throw New ArgumentException(String.Format("{0} does not inherit from {1}", readerType.FullName, GetType(ObjectXmlWriter).Name), NameOf(Type))
+          Throw New ArgumentException(String.Format("{0} does not inherit from {1}", readerType.FullName, GetType(ObjectXmlWriter).Name), NameOf(readerType))
         End If
       End If
     End Sub
