@@ -108,8 +108,9 @@ Namespace Properties
             Dim methodInfo As MethodInfo = prop.Owner.GetType().GetMethod(Me.MethodName, bindingFlags)
             Dim isValid As Boolean
             ' Exactly two parameters. Only the first parameter type is checked; the second
-            ' receives the value after Convert.ChangeType, so "5" becomes 5 for an Integer
-            ' parameter. A value that cannot be converted throws before the method runs.
+            ' receives the value as is when it already fits, else after Convert.ChangeType, so
+            ' "5" becomes 5 for an Integer parameter. A value that cannot be converted throws
+            ' before the method runs.
             If methodInfo IsNot Nothing AndAlso methodInfo.GetParameters().Length = 2 Then
 
                 'More specific signature validation
@@ -128,10 +129,10 @@ Namespace Properties
 
                 If methodInfo.ReturnType Is GetType(Void) Then
                     'If void do not assign value to returned value
-                    methodInfo.Invoke(If(Me.[Static], Nothing, prop.Owner), New Object() {prop, Convert.ChangeType(value, methodInfo.GetParameters()(1).ParameterType)})
+                    methodInfo.Invoke(If(Me.[Static], Nothing, prop.Owner), New Object() {prop, ConvertArgument(value, methodInfo.GetParameters()(1).ParameterType)})
                 Else
                     'The value returned by the validation method replaces the validated value
-                    value = methodInfo.Invoke(If(Me.[Static], Nothing, prop.Owner), New Object() {prop, Convert.ChangeType(value, methodInfo.GetParameters()(1).ParameterType)})
+                    value = methodInfo.Invoke(If(Me.[Static], Nothing, prop.Owner), New Object() {prop, ConvertArgument(value, methodInfo.GetParameters()(1).ParameterType)})
                 End If
 
             Catch ex As TargetInvocationException
@@ -139,6 +140,13 @@ Namespace Properties
             End Try
 
             Return value
+        End Function
+
+        Private Shared Function ConvertArgument(ByVal value As Object, ByVal parameterType As Type) As Object
+            If parameterType.IsInstanceOfType(value) Then
+                Return value
+            End If
+            Return Convert.ChangeType(value, parameterType)
         End Function
 
         Private Function ValidateWithValidatorMethod(ByVal prop As ObjectProperty, ByVal value As Object) As Object
