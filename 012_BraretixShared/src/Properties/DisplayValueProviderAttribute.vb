@@ -77,9 +77,9 @@ Namespace Properties
             'created does not have an owner.  Subsequent ones do because they are created as part of 
             'loading and loading eventually leads back to the owner having a reference to the property
             If prop.Owner Is Nothing Then
-                ' Without an owner the callback and method are skipped. A Nothing Value throws
-                ' NullReferenceException here.
-                Return prop.Value.ToString
+                ' Without an owner the callback and method are skipped. A Nothing Value yields
+                ' an empty string.
+                Return If(prop.Value Is Nothing, String.Empty, prop.Value.ToString)
             End If
 
             'then we need to see if a callback is defined
@@ -99,7 +99,7 @@ Namespace Properties
             ElseIf methodInfo.GetParameters().Length <= 1 Then
 
                 'More specific signature validation (i.e. needs to be looked at from the method return type and allowed parameters)
-                If methodInfo.GetParameters().Count = 1 AndAlso Not GetType(ObjectProperty).IsAssignableFrom(methodInfo.GetParameters()(0).ParameterType) Then
+                If methodInfo.GetParameters().Count = 1 AndAlso Not methodInfo.GetParameters()(0).ParameterType.IsAssignableFrom(prop.GetType()) Then
                     'throw the exception below
                 ElseIf Not GetType(String).IsAssignableFrom(methodInfo.ReturnType) Then
                     'throw the exception below
