@@ -183,15 +183,17 @@ Public Class DynamicAttributeCollection
     Public Function GetAttributes(ByVal attributeType As Type, ByVal inherit As Boolean) As List(Of Attribute)
         Dim attributes As New List(Of Attribute)()
 
-        For Each attribute As Attribute In Me.m_Attributes
-            ' With inherit, subclasses of attributeType match as well. Without it, only the exact
-            ' type matches.
-            If inherit AndAlso attributeType.IsAssignableFrom(attribute.GetType()) Then
-                attributes.Add(attribute)
-            ElseIf Not inherit AndAlso attribute.GetType() Is attributeType Then
-                attributes.Add(attribute)
-            End If
-        Next
+        SyncLock Me.m_Lock
+            For Each attribute As Attribute In Me.m_Attributes
+                ' With inherit, subclasses of attributeType match as well. Without it, only the exact
+                ' type matches.
+                If inherit AndAlso attributeType.IsAssignableFrom(attribute.GetType()) Then
+                    attributes.Add(attribute)
+                ElseIf Not inherit AndAlso attribute.GetType() Is attributeType Then
+                    attributes.Add(attribute)
+                End If
+            Next
+        End SyncLock
 
         Return attributes
     End Function
@@ -202,7 +204,7 @@ Public Class DynamicAttributeCollection
         For Each attribute As Attribute In Me.m_Attributes
             If inherit AndAlso GetType(T).IsAssignableFrom(attribute.GetType()) Then
                 attributes.Add(CType(CObj(attribute), T))
-            ElseIf Not inherit AndAlso TypeOf attribute Is T Then
+            ElseIf Not inherit AndAlso attribute.GetType() Is GetType(T) Then
                 attributes.Add(CType(CObj(attribute), T))
             End If
         Next
