@@ -151,10 +151,30 @@ Namespace Properties
                 ' EntryCreated is raised here, before the new collection is stored. Handlers of
                 ' that event will not find the key in this dictionary yet.
                 collection = CreateEntry(key)
-                AddEntry(key, collection)
+                Dim existingCollection As DynamicAttributeCollection = Nothing
+                SyncLock Lock
+                    If m_Entries.TryGetValue(key, existingCollection) Then Return existingCollection
+                    m_Entries.Add(key, collection)
+                End SyncLock
+                OnEntryAdded(New DynamicAttributesDictionaryEntryEventArgs(Of TKey)(key, collection))
                 Return collection
             End If
         End Function
+
+        Private Sub RemoveEntryIfEmpty(key As TKey, collection As DynamicAttributeCollection)
+            Dim isRemoved As Boolean = False
+            Dim currentCollection As DynamicAttributeCollection = Nothing
+            SyncLock collection.Lock
+                SyncLock Lock
+                    If collection.Count = 0 AndAlso m_Entries.TryGetValue(key, currentCollection) AndAlso currentCollection Is collection Then
+                        isRemoved = m_Entries.Remove(key)
+                    End If
+                End SyncLock
+            End SyncLock
+            If isRemoved Then
+                OnEntryRemoved(New DynamicAttributesDictionaryEntryEventArgs(Of TKey)(key, collection))
+            End If
+        End Sub
 
 
         ''' <summary>
@@ -211,7 +231,7 @@ Namespace Properties
                 Dim isEmptied As Boolean = False
                 ' The delegate and the count check run under the collection's own lock, so the
                 ' count reflects this removal and not a later addition from another thread. The
-                ' entry itself is removed after that lock is released.
+                ' entry itself is removed afterwards only if it is still empty.
                 SyncLock collection.Lock
                     removeDelegate.Invoke(collection)
                     isEmptied = collection.Count = 0
@@ -219,7 +239,7 @@ Namespace Properties
                 If isEmptied Then
                     'If after removal no more attrbute exists in the entry collection,
                     ' remove the entry (or associate attribute collection) from this dictionary
-                    RemoveEntry(key)
+                    RemoveEntryIfEmpty(key, collection)
                 End If
             End If
         End Sub
@@ -429,7 +449,11 @@ Namespace Properties
         End Function
 
         Public Sub Add(key As TKey, value As DynamicAttributeCollection) Implements IDictionary(Of TKey, DynamicAttributeCollection).Add
-            AddEntry(key, value)
+            If value Is Nothing Then Throw New ArgumentNullException(String.Format("{0}", "value"), String.Format("{0} argument cannot be null.", "value"))
+            SyncLock Lock
+                m_Entries.Add(key, value)
+            End SyncLock
+            OnEntryAdded(New DynamicAttributesDictionaryEntryEventArgs(Of TKey)(key, value))
         End Sub
 
         Public Function Remove(key As TKey) As Boolean Implements IDictionary(Of TKey, DynamicAttributeCollection).Remove
