@@ -263,7 +263,7 @@ Namespace Properties
 
             RaiseEvent ExpressionResolveException(Me, e)
 
-            If TypeOf Owner Is IExpressionPropertyContainer Then
+            If TypeOf Owner Is IExpressionFormulaPropertyContainer Then
                 DirectCast(Owner, IExpressionFormulaPropertyContainer).NotifyPropertyExpressionResolveException(e)
             End If
         End Sub
