@@ -72,9 +72,11 @@ Namespace Properties
         ''' <summary>Add a new Relation</summary>
         ''' <param name="relation">The Relation to add</param>
         Public Sub Add(relation As ExpressionPropertyRelation)
-            ' The result is not checked. Adding a relation already in the set appends it again to
-            ' both lists and raises RelationAdded with both first flags False.
-            m_Relations.Add(relation)
+            ' A relation already in the set is ignored: the lists are left as they are and no
+            ' event is raised.
+            If Not m_Relations.Add(relation) Then
+                Return
+            End If
 
             Dim isFirstPropertyRelation As Boolean = False
             AddToPropertyRelations(relation, isFirstPropertyRelation)
