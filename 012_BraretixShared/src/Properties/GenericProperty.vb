@@ -331,7 +331,6 @@ Namespace Properties
 
         Protected Overrides Sub SetStringValueFromXml(ByVal value As String)
             If Me.HasAttribute(Of NumericRepresentationAttribute)() Then
-                Dim v As Long = DirectCast(Me.Value, IConvertible).ToInt64(CultureInfo.InvariantCulture)
                 Select Case Me.GetAttribute(Of NumericRepresentationAttribute)().Representation
                     Case NumericRepresentation.Binary
                         ' The text is parsed as Int64, then changed to T. A result outside T's
