@@ -637,10 +637,12 @@ Namespace Properties
     ''' "Width" selects "Layout/Main/Width".
     ''' </summary>
     Private Function GetElementNodeForReading(ByVal parentNode As XmlNode) As XmlNode
-      If (Me.Owner.GetType().IsDefined(GetType(DefaultXmlElementPathAttribute), True)) Then
+      If (Me.Owner IsNot Nothing AndAlso Me.Owner.GetType().IsDefined(GetType(DefaultXmlElementPathAttribute), True)) Then
         Dim pathAttr As DefaultXmlElementPathAttribute = DirectCast(Me.Owner.GetType().GetCustomAttributes(GetType(DefaultXmlElementPathAttribute), True)(0), DefaultXmlElementPathAttribute)
 
         parentNode = parentNode.SelectSingleNode(pathAttr.Path.Replace("\", "/"))
+
+        If (parentNode Is Nothing) Then Return Nothing
       End If
 
       Dim elemPathAttr As XmlElementPathAttribute = CType(Me.GetAttribute(GetType(XmlElementPathAttribute)), XmlElementPathAttribute)
@@ -898,7 +900,7 @@ Namespace Properties
 
     Public Overridable Sub ValidateProperties() Implements IObjectPropertyContainer.ValidateProperties
       For Each childProp As ObjectProperty In Me.Properties
-        childProp.ValidateProperty(childProp)
+        Me.ValidateProperty(childProp)
       Next
     End Sub
 
