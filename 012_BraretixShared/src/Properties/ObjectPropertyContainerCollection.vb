@@ -222,10 +222,10 @@ Namespace Properties
         ''' </remarks>
         Protected Overridable Sub OnItemPropertyValueChanging(ByVal sender As Object, ByVal e As PropertyValueChangingEventArgs)
             If EnsureNamesUnique AndAlso Not Deserializing Then
-                ' Only a change to the property named "Name" is checked. The sender is part of the
-                ' scan, so setting a name equal to its own current name, ignoring case, also
-                ' throws. Unlike insertion, a clash here is rejected rather than renamed.
-                If e.Property.Name = "Name" AndAlso Me.Any(Function(element) String.Equals(element.Name, CStr(e.NewValue), StringComparison.InvariantCultureIgnoreCase)) Then
+                ' Only a change to the property named "Name" is checked. The sender is left out of
+                ' the scan, so it may take its own current name in any case. Unlike insertion, a
+                ' clash here is rejected rather than renamed.
+                If e.Property.Name = "Name" AndAlso Me.Any(Function(element) Not Object.ReferenceEquals(element, sender) AndAlso String.Equals(element.Name, CStr(e.NewValue), StringComparison.InvariantCultureIgnoreCase)) Then
                     ' The exception reaches the code that assigned the new name before the
                     ' collection's own ItemPropertyValueChanging is raised.
                     Throw New ArgumentException($"The name '{e.NewValue}' already exist in the collection.")
