@@ -236,7 +236,9 @@ Namespace Properties
       End Sub
 
       Public Function RemoveElement(ByVal key As String) As Boolean Implements IKeyedCollection.RemoveElement
+         Dim countBefore As Integer = Count
          Remove(GetElementFromKey(key))
+         Return Count < countBefore
       End Function
 
    End Class
