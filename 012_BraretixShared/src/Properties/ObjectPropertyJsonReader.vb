@@ -80,7 +80,7 @@ Namespace Properties
 
             ' Returns the enclosing JProperty, so a match that is an array item or the root yields
             ' Nothing.
-            Return (TryCast(node.SelectToken(jsonPropName)?.Parent, JProperty))
+            Return (TryCast(node?.SelectToken(jsonPropName)?.Parent, JProperty))
         End Function
 
 
