@@ -50,10 +50,11 @@ Namespace Properties
 					Case referenceNode IsNot Nothing
 						' The property is an indexable object.
 						Dim objInContainer As IObjectPropertyContainer = TryCast(element, IObjectPropertyContainer)
-						' Weak mode writes the item's name when the item is a container. Otherwise
+						' Weak mode writes the item's name when the item is a container and the list
+						' supports name lookup. Otherwise
 						' the item's position is written; the third item gives "2". An item not
 						' found in the list gives "-1".
-						If options.RepresentationMode = QueryRepresentation.Weak AndAlso objInContainer IsNot Nothing Then
+						If options.RepresentationMode = QueryRepresentation.Weak AndAlso objInContainer IsNot Nothing AndAlso IsNameIndexable(referenceNode) Then
 							Dim identIdentifierInfo As New QueryIdentifierInfo(objInContainer.Name, QueryRepresentation.Weak)
 							writer.WriteIndexer(identIdentifierInfo)
 						Else
@@ -129,6 +130,11 @@ Namespace Properties
 		End Function
 
 #Region "Implementation methods"
+
+		Private Shared Function IsNameIndexable(list As IList) As Boolean
+			Dim listType As Type = ReflectionTools.TryGetGenericConstructedTypeOf(list.[GetType](), GetType(IList(Of )))
+			Return listType IsNot Nothing AndAlso ReflectionTools.IsTypeOf(listType.GetGenericArguments()(0), GetType(IObjectPropertyContainer))
+		End Function
 
 		Private Shared Function ResolvePropertyFromQueryElement(container As IObjectPropertyContainer, queryElement As IQueryElementInfo) As IObjectPropertyContainer
 			Dim prop As ObjectProperty = ResolvePropertyFromName(container, queryElement.Name)
