@@ -153,7 +153,6 @@ Namespace Properties
     ''' </summary>
     Protected Overrides Sub SetStringValueFromXml(value As String)
       If (Me.ObjectToRead.HasAttribute(Of NumericRepresentationAttribute)()) Then
-        Dim v = DirectCast(Me.ObjectToRead.Value, IConvertible).ToInt64(System.Globalization.CultureInfo.InvariantCulture)
         Select Case Me.ObjectToRead.GetAttribute(Of NumericRepresentationAttribute)().Representation
           Case NumericRepresentation.Binary
             ' Base-2 and base-16 text is read as a two's-complement Int64, so sixteen F digits
