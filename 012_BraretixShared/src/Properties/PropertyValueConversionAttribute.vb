@@ -119,9 +119,9 @@ Namespace Properties
 			Dim method As MethodInfo = prop.Owner.GetType().GetMethod(CanConvertMethodName, bindingFlags)
 
 			Dim hasValidSignature As Boolean = False
-			' The first parameter may be ObjectProperty or one of its base types. The other
+			' The first parameter may be the property's type or one of its base types. The other
 			' parameters and the Boolean return must match exactly.
-			If method IsNot Nothing AndAlso method.GetParameters().Length = 3 AndAlso GetType(ObjectProperty).IsAssignableFrom(method.GetParameters(0).ParameterType) AndAlso GetType(Object) Is method.GetParameters(1).ParameterType AndAlso GetType(Type) Is method.GetParameters(2).ParameterType AndAlso GetType(Boolean) Is method.ReturnType Then
+			If method IsNot Nothing AndAlso method.GetParameters().Length = 3 AndAlso method.GetParameters(0).ParameterType.IsAssignableFrom(prop.GetType()) AndAlso GetType(Object) Is method.GetParameters(1).ParameterType AndAlso GetType(Type) Is method.GetParameters(2).ParameterType AndAlso GetType(Boolean) Is method.ReturnType Then
 				hasValidSignature = True
 			End If
 			If Not hasValidSignature Then
@@ -156,7 +156,7 @@ Namespace Properties
 			Dim hasValidSignature As Boolean = False
 			' The return type must be exactly Object. A method declared with a narrower return
 			' type is rejected.
-			If method IsNot Nothing AndAlso method.GetParameters().Length = 3 AndAlso GetType(ObjectProperty).IsAssignableFrom(method.GetParameters(0).ParameterType) AndAlso GetType(Object) Is method.GetParameters(1).ParameterType AndAlso GetType(Type) Is method.GetParameters(2).ParameterType AndAlso GetType(Object) Is method.ReturnType Then
+			If method IsNot Nothing AndAlso method.GetParameters().Length = 3 AndAlso method.GetParameters(0).ParameterType.IsAssignableFrom(prop.GetType()) AndAlso GetType(Object) Is method.GetParameters(1).ParameterType AndAlso GetType(Type) Is method.GetParameters(2).ParameterType AndAlso GetType(Object) Is method.ReturnType Then
 				hasValidSignature = True
 			End If
 			If Not hasValidSignature Then
