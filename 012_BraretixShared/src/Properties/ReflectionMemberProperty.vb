@@ -12,6 +12,7 @@ Public Class ReflectionMemberProperty(Of T)
 #Region "Fields"
 
     Private m_Member As System.Reflection.MemberInfo
+    Private m_MemberOwner As Object
 
     Private m_LastKnownValue As T
     ''' <summary>
@@ -81,6 +82,7 @@ Public Class ReflectionMemberProperty(Of T)
 
     Public Sub New(ByVal owner As Object, ByVal name As String, ByVal memberName As String, ByVal memberOwner As Object)
         MyBase.New(owner, name)
+        m_MemberOwner = memberOwner
 
         ' Looks on memberOwner's type, public or not, for a property first and then a field. When
         ' both share a name, the property wins.
@@ -95,11 +97,13 @@ Public Class ReflectionMemberProperty(Of T)
 
     Public Sub New(ByVal owner As Object, ByVal name As String, ByVal member As System.Reflection.PropertyInfo)
         MyBase.New(owner, name)
+        m_MemberOwner = owner
         AssignMember(member)
     End Sub
 
     Public Sub New(ByVal owner As Object, ByVal name As String, ByVal member As System.Reflection.FieldInfo)
         MyBase.New(owner, name)
+        m_MemberOwner = owner
         AssignMember(member)
     End Sub
 
@@ -109,8 +113,8 @@ Public Class ReflectionMemberProperty(Of T)
         If m_Member IsNot Nothing Then
             ' Changes made on the owner directly, not through this object, arrive through
             ' OnOwnerPropertyChanged.
-            If TypeOf Owner Is System.ComponentModel.INotifyPropertyChanged Then
-                AddHandler DirectCast(Owner, System.ComponentModel.INotifyPropertyChanged).PropertyChanged, AddressOf OnOwnerPropertyChanged
+            If TypeOf m_MemberOwner Is System.ComponentModel.INotifyPropertyChanged Then
+                AddHandler DirectCast(m_MemberOwner, System.ComponentModel.INotifyPropertyChanged).PropertyChanged, AddressOf OnOwnerPropertyChanged
             End If
         End If
     End Sub
@@ -141,9 +145,9 @@ Public Class ReflectionMemberProperty(Of T)
         Dim result As T
 
         If TypeOf m_Member Is System.Reflection.FieldInfo Then
-            result = CType(DirectCast(m_Member, System.Reflection.FieldInfo).GetValue(Owner), T)
+            result = CType(DirectCast(m_Member, System.Reflection.FieldInfo).GetValue(m_MemberOwner), T)
         Else
-            result = CType(DirectCast(m_Member, System.Reflection.PropertyInfo).GetValue(Owner), T)
+            result = CType(DirectCast(m_Member, System.Reflection.PropertyInfo).GetValue(m_MemberOwner), T)
         End If
 
         ' The first read seeds the last known value, so the first owner-side change has an old
@@ -264,9 +268,9 @@ Public Class ReflectionMemberProperty(Of T)
             m_ModifyingValue = True
 
             If TypeOf m_Member Is System.Reflection.FieldInfo Then
-                DirectCast(m_Member, System.Reflection.FieldInfo).SetValue(Owner, value)
+                DirectCast(m_Member, System.Reflection.FieldInfo).SetValue(m_MemberOwner, value)
             Else
-                DirectCast(m_Member, System.Reflection.PropertyInfo).SetValue(Owner, value)
+                DirectCast(m_Member, System.Reflection.PropertyInfo).SetValue(m_MemberOwner, value)
 
                 If Object.Equals(value, Me.PropertyResetValue) Then
                     result = True
