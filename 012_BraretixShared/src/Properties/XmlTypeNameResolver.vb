@@ -152,7 +152,9 @@ Public Class XmlTypeNameResolver
         If objType Is Nothing Then
             result = Nothing
         Else
-            If GetType(IConvertible).IsAssignableFrom(objType) Then
+            If objType.IsEnum Then
+                result = [Enum].Parse(objType, elementNode.InnerText)
+            ElseIf GetType(IConvertible).IsAssignableFrom(objType) Then
                 result = Convert.ChangeType(elementNode.InnerText, objType, System.Globalization.CultureInfo.InvariantCulture)
             Else
                 result = Activator.CreateInstance(objType)
