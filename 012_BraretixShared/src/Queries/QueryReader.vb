@@ -19,9 +19,9 @@ Namespace Queries
     End Sub
 
     Public Function ReadElement() As IQueryElementInfo
-      ' An element ends at the first "/" not preceded by "^", so "a/b[1]/c" returns "a" and leaves
-      ' "b[1]/c".
-      Const expression As String = "^(?<Element>.+?)(?<Separator>/(?<!\^/)|$)(?<Remaining>.*)"
+      ' An element ends at the first "/" not escaped by an odd run of "^", so "a/b[1]/c" returns
+      ' "a" and leaves "b[1]/c", and "a^^/b" returns "a^^".
+      Const expression As String = "^(?<Element>.+?)(?<Separator>/(?<=(?<!\^)(?:\^\^)*/)|$)(?<Remaining>.*)"
       Dim matchResult As Match = Regex.Match(m_RemainingQuery, expression)
 
       If (Not matchResult.Success) Then
@@ -41,7 +41,7 @@ Namespace Queries
     Public Function CreateElementInfo(queryElement As String) As IQueryElementInfo
       ' Only an element that ends in an unescaped "]" is indexed, so "items[3]" gives name "items"
       ' and index "3".
-      Const expression As String = "(?<Name>.+?)(?<IndexerStart>\[(?<!\^\[))(?<Index>.+?)(?<IndexerEnd>\](?<!\^\]))$"
+      Const expression As String = "(?<Name>.+?)(?<IndexerStart>\[(?<=(?<!\^)(?:\^\^)*\[))(?<Index>.+?)(?<IndexerEnd>\](?<=(?<!\^)(?:\^\^)*\]))$"
       Dim matchResult As Match = Regex.Match(queryElement, expression)
       If (matchResult.Success) Then
         Dim elementName As String = matchResult.Groups("Name").Value
@@ -53,7 +53,7 @@ Namespace Queries
     Public Function CreateIdentifierInfo(queryIdentifier As String) As QueryIdentifierInfo
       ' The pattern is not anchored, so the first quoted span becomes the value and any text
       ' around it is ignored.
-      Const expression As String = "(?<WeakIdentifierStart>""(?<!\^""))(?<WeakIdentifier>.*?)(?<WeakIdentifierEnd>""(?<!\^""))"
+      Const expression As String = "(?<WeakIdentifierStart>""(?<=(?<!\^)(?:\^\^)*""))(?<WeakIdentifier>.*?)(?<WeakIdentifierEnd>""(?<=(?<!\^)(?:\^\^)*""))"
       Dim matchResult As Match = Regex.Match(queryIdentifier, expression)
       If (matchResult.Success) Then
         Dim elementName As String = QueryFormatingHelper.UnescapeReservedCharacters(matchResult.Groups("WeakIdentifier").Value)
