@@ -23,7 +23,7 @@ Namespace Queries
 
     Public Shared Function IsComplexQueryScheme(schemedQuery As String) As Boolean
       'Search for unescaped separator parts
-      Const expression As String = "(?<Separator>\|(?<!\^\|))"
+      Const expression As String = "(?<Separator>\|(?<!(?<!\^)\^(?:\^\^)*\|))"
       Dim matches As MatchCollection = Regex.Matches(schemedQuery, expression)
       Return (matches.Count <> 0)
     End Function
@@ -42,7 +42,7 @@ Namespace Queries
       Dim schemeInfo As New ComplexQuerySchemeInfo
       ' Splits at unescaped "|" and leaves escapes inside the part text. Each part must parse as
       ' key:query or this throws. Empty input yields no parts.
-      Const expression As String = "(?<Part>.+?)(?<Separator>\|(?<!\^\|)|$)"
+      Const expression As String = "(?<Part>.+?)(?<Separator>\|(?<!(?<!\^)\^(?:\^\^)*\|)|$)"
       Dim matches As MatchCollection = Regex.Matches(schemedQuery, expression)
 
       For Each m In matches
