@@ -49,7 +49,7 @@ Public Class CallMethodRule
             If Not EvaluateConditionOnObject(obj, ObjectCondition) Then
                 Continue For
             End If
-            Dim target As Object = Nothing
+            Dim target As Object = obj
             If Not String.IsNullOrEmpty(ObjectPath) Then
                 target = ObjectTools.GetObjectFromQuery(obj, ObjectPath)
             End If
