@@ -15,7 +15,7 @@ Public Class ObjectCopyRule
 
     Private m_FromPath As String
     Private m_ToPath As String
-    Private m_FixedValue As String
+    Private m_FixedValue As Boolean
     Private m_ScaleFactor As Double
     Private m_Offset As Double
 
@@ -37,11 +37,11 @@ Public Class ObjectCopyRule
         End Set
     End Property
 
-    Public Property FixedValue As String
+    Public Property FixedValue As Boolean
         Get
             Return m_FixedValue
         End Get
-        Set(value As String)
+        Set(value As Boolean)
             m_FixedValue = value
         End Set
     End Property
@@ -98,8 +98,9 @@ Public Class ObjectCopyRule
                 Continue For
             End If
             Dim value As Object
-            If Not String.IsNullOrEmpty(FixedValue) Then
-                value = FixedValue
+            ' In fixed mode the from attribute text is itself the value, not a path.
+            If FixedValue Then
+                value = FromPath
             Else
                 value = ObjectTools.GetObjectFromQuery(obj, FromPath)
             End If
