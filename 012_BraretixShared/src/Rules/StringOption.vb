@@ -35,9 +35,10 @@ Namespace Rules
 
         Public Sub New(ByVal owner As Object, ByVal xmlNode As XmlNode)
             MyBase.New(owner, xmlNode)
-            ' A missing defaultValue attribute gives an empty string. The saved value stays
-            ' Nothing until Save runs.
+            ' A missing defaultValue attribute gives an empty string. The loaded value is also
+            ' the saved value until Save runs.
             m_Value = Xml.XmlTools.GetAttributeValue("defaultValue", xmlNode, String.Empty)
+            m_OldValue = m_Value
         End Sub
 
         Public Overrides Sub Save(ByVal force As Boolean)
