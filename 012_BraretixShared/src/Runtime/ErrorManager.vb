@@ -220,6 +220,7 @@ Namespace Runtime
     End Sub
 
     Private Shared Sub InternalLogError(ByVal exceptionToLog As Exception, ByVal isUnhandled As Boolean, ByVal isTerminating As Boolean, ByVal backgroundOnly As Boolean, ByVal extraMessage As String)
+      If Not m_Enabled Then Return
 
       If UseNLog Then
         Dim logEvent As New log.LogEventInfo() With { _
@@ -249,7 +250,12 @@ Namespace Runtime
         Return
       End If
 
-      For Each logger As ILogger In m_Loggers
+      Dim loggers As ILogger()
+      SyncLock GetType(ErrorManager)
+        loggers = m_Loggers.ToArray()
+      End SyncLock
+
+      For Each logger As ILogger In loggers
         ' Only IExceptionLogger instances get errors. With backgroundOnly, only loggers with
         ' IsBackgroundLogger set receive them.
         If Not TypeOf logger Is IExceptionLogger Then
@@ -268,6 +274,7 @@ Namespace Runtime
     End Sub
 
     Private Shared Sub InternalLogMessage(ByVal message As String, ByVal title As String, ByVal severity As MessageSeverity, ByVal backgroundOnly As Boolean)
+      If Not m_Enabled Then Return
       If UseNLog Then
         ' The title becomes part of the NLog logger name, so rules can route by title.
         Dim logger As log.Logger = log.LogManager.GetLogger(ErrorManagerLogger & title)
@@ -275,7 +282,12 @@ Namespace Runtime
         Return
       End If
 
-      For Each logger As ILogger In m_Loggers
+      Dim loggers As ILogger()
+      SyncLock GetType(ErrorManager)
+        loggers = m_Loggers.ToArray()
+      End SyncLock
+
+      For Each logger As ILogger In loggers
         If Not TypeOf logger Is IMessageLogger Then
           Continue For
         ElseIf backgroundOnly AndAlso Not logger.IsBackgroundLogger Then
