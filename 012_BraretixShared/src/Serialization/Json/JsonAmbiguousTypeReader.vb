@@ -32,7 +32,7 @@ Namespace Serialization.Json
     End Property
 
     Public Overrides Function CanConvert(objectType As Type) As Boolean
-      Return m_AmbiguousType.IsAssignableFrom(objectType)
+      Return objectType Is m_AmbiguousType
     End Function
 
     Sub New(ByVal ambiguousType As Type)
