@@ -51,8 +51,7 @@ Namespace Serialization.Json
     Public Function Deserialize(Of T)(ByVal stream As Stream) As T
       Dim jsonContent As String
 
-      Using streamReader As New StreamReader(stream)
-        stream.Seek(0, SeekOrigin.Begin)
+      Using streamReader As New StreamReader(stream, Encoding.UTF8, True, 1024, True)
         jsonContent = streamReader.ReadToEnd
       End Using
       Return Deserialize(Of T)(jsonContent)
