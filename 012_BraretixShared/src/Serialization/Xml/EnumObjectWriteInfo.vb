@@ -42,7 +42,7 @@ Namespace Serialization.Xml
                 WriteType(writer, newNode, "Enum")
                 WriteElementType(writer, newNode, Me.ObjectType)
             End If
-            newNode.InnerText = PrimitiveObjectWriteInfo.ConvertValueToString(CInt(Me.Value))
+            newNode.InnerText = PrimitiveObjectWriteInfo.ConvertValueToString(Convert.ChangeType(Me.Value, [Enum].GetUnderlyingType(Me.Value.GetType())))
         End Sub
 
     End Class
