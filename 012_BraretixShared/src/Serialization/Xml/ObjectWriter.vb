@@ -14,7 +14,7 @@ Namespace Serialization.Xml
         Private m_Binder As SerializationBinder
 
         Private m_Context As StreamingContext
-        Private m_SurrogateSelector As SurrogateSelector
+        Private m_SurrogateSelector As ISurrogateSelector
         Private m_IdGenerator As New ObjectIDGenerator
         Private m_Converter As New FormatterConverter
 
@@ -49,9 +49,8 @@ Namespace Serialization.Xml
                 Return Me.m_SurrogateSelector
             End Get
             Set(value As ISurrogateSelector)
-                ' Only SurrogateSelector or derived instances are accepted. Any other
-                ' ISurrogateSelector fails this cast.
-                Me.m_SurrogateSelector = DirectCast(value, SurrogateSelector)
+                ' Any ISurrogateSelector implementation is accepted.
+                Me.m_SurrogateSelector = value
             End Set
         End Property
 
@@ -164,16 +163,18 @@ Namespace Serialization.Xml
             ' becomes "img_1.png", then "img_2.png".
             If IO.Path.HasExtension(name) Then
                 Dim ext As String = IO.Path.GetExtension(name)
+                Dim baseName As String = name
                 Dim idx As Int32
                 While XmlSerializationTools.ExistsOuterEntry(name, OuterEntries)
                     idx += 1
-                    name = IO.Path.Combine(IO.Path.GetDirectoryName(name), IO.Path.GetFileNameWithoutExtension(name) & "_" & idx & ext)
+                    name = IO.Path.Combine(IO.Path.GetDirectoryName(baseName), IO.Path.GetFileNameWithoutExtension(baseName) & "_" & idx & ext)
                 End While
             Else
+                Dim baseName As String = name
                 Dim idx As Int32
                 While XmlSerializationTools.ExistsOuterEntry(name, OuterEntries)
                     idx += 1
-                    name = name & "_" & idx
+                    name = baseName & "_" & idx
                 End While
             End If
             Return name
