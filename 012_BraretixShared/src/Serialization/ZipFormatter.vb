@@ -113,6 +113,10 @@ Public Class ZipFormatter
         Dim mainStream As Stream = New MemoryStream()
 
         Me.LogSerializationDetails()
+        If Me.XmlFormatter IsNot Nothing AndAlso Me.XmlFormatter.OuterEntries IsNot Nothing Then
+            Me.Logger.Trace("Clearing outer entries of a previous serialization")
+            Me.XmlFormatter.OuterEntries.Clear()
+        End If
         Me.Logger.Debug("Serializing Stream...")
         Me.Formatter.Serialize(mainStream, graph)
         Me.Logger.Trace("Adding main stream as outer entry {0}", Me.MainEntryName)
@@ -122,9 +126,11 @@ Public Class ZipFormatter
             localEntries.AddRange(Me.XmlFormatter.OuterEntries)
         End If
         Me.Logger.Debug("Adding {0} external entries", Me.ExternalEntries.Count)
-        Me.ExternalEntries.AddRange(localEntries.ConvertAll(Function(x) DirectCast(x, IZipEntry)))
+        Dim allEntries As New List(Of IZipEntry)(Me.ExternalEntries)
+        allEntries.AddRange(localEntries.ConvertAll(Function(x) DirectCast(x, IZipEntry)))
         Me.Logger.Debug("Compressing Serialized Stream...")
-        ZipCompressionTools.CompressStreams(Me.ExternalEntries, outputStream, Me.CompressionLevel)
+        ZipCompressionTools.CompressStreams(allEntries, outputStream, Me.CompressionLevel)
+        mainStream.Dispose()
         Me.Logger.Debug("Zip Serialization done.")
     End Sub
     ''' <summary>
@@ -149,13 +155,13 @@ Public Class ZipFormatter
         If Me.XmlFormatter IsNot Nothing AndAlso Me.XmlFormatter.OuterEntries IsNot Nothing Then
             For Each e As ZipEntry In entries
                 If e.Name <> Me.MainEntryName Then
-                    Using externalStream As New MemoryStream()
-                        Me.Logger.Trace("Build outer entry {0}", e.Name)
-                        StreamUtils.Copy(e.Stream, externalStream, New Byte(4096) {})
-                        Dim outerEntry As New ZipEntry(e.Name, externalStream)
-                        Me.XmlFormatter.OuterEntries.Add(outerEntry)
-                        Me.ExternalEntries.Add(outerEntry)
-                    End Using
+                    Dim externalStream As New MemoryStream()
+                    Me.Logger.Trace("Build outer entry {0}", e.Name)
+                    StreamUtils.Copy(e.Stream, externalStream, New Byte(4096) {})
+                    externalStream.Position = 0
+                    Dim outerEntry As New ZipEntry(e.Name, externalStream)
+                    Me.XmlFormatter.OuterEntries.Add(outerEntry)
+                    Me.ExternalEntries.Add(outerEntry)
                 End If
             Next
         End If
