@@ -130,7 +130,7 @@ Public NotInheritable Class ArrayTools
                 array(i / 2) = byteString.Substring(i, 2)
             Next
         Else
-            array = byteString.Split(New Char() {CChar(separator)}, StringSplitOptions.RemoveEmptyEntries)
+            array = byteString.Split(New String() {separator}, StringSplitOptions.RemoveEmptyEntries)
         End If
 
         Dim result(array.Length - 1) As Byte
@@ -176,7 +176,7 @@ Public NotInheritable Class ArrayTools
     ''' <param name="elements">The one-dimensional <see cref="T:System.Array"/> to sort.</param><param name="index">The zero-based starting index of the range to sort.</param><param name="length">The number of elements in the range to sort.</param><param name="comparer">The <see cref="T:System.Collections.Generic.IComparer`1"/> implementation to use when comparing elements, or null to use the default <see cref="P:System.Collections.Generic.Comparer`1.Default"/> implementation of <see cref="T:System.Collections.Generic.IComparer`1"/> for the type of element.</param><exception cref="ArgumentNullException">elements is null and <paramref name="index"/> and <paramref name="length"/> is not 0.</exception><exception cref="ArgumentException">length is less than 0.<paramref name="comparer"/> caused an error during the sort. For example, <paramref name="comparer"/> might not return 0 when comparing an item with itself.<paramref name="index"/> and <paramref name="length"/> do not specify a valid range in <paramref name="elements"/>.The implementation of the <paramref name="comparer"/> caused an error during the sort.</exception><exception cref="ArgumentOutOfRangeException">index is less than 0.length is less than 0.</exception><typeparam name="T">The type of the elements of <paramref name="elements"/>.</typeparam>
     ''' <filterpriority>1</filterpriority>
     Public Shared Sub QuickSort(Of T)(elements As T(), index As Integer, length As Integer, comparer As IComparer(Of T))
-        If elements Is Nothing OrElse Not (elements.Length <> 0) Then
+        If elements Is Nothing OrElse Not (elements.Length <> 0) OrElse length = 0 Then
             Return
         End If
         If comparer Is Nothing Then
