@@ -705,11 +705,11 @@ Namespace Tools
                 ' throws ArgumentException.
                 stringValue = Convert.ToString(data(ix), base)
                 If uppercase Then stringValue = stringValue.ToUpper()
-                ' Every byte after the first is always padded to two characters, so digits of
-                ' adjacent bytes never run together. padLeft affects only the first byte. Example:
-                ' without it, the bytes above print "10F".
+                ' Every byte after the first is always padded to the width of the largest byte in
+                ' the base, so digits of adjacent bytes never run together. padLeft affects only
+                ' the first byte. Example: without it, the bytes above print "10F".
                 If ix > 0 OrElse padLeft Then
-                    stringValue = stringValue.PadLeft(2, "0"c)
+                    stringValue = stringValue.PadLeft(Convert.ToString(Byte.MaxValue, base).Length, "0"c)
                 End If
                 resultingString &= stringValue
             Next
