@@ -63,10 +63,10 @@ Namespace Tools
                 End If
             Next
 
-            ' TrimEnd strips any trailing run of the separator's characters, not just the last
-            ' separator. So an item ending in one of them loses it. Example: items "a" and "b,"
-            ' joined with ", " give "a, b".
-            Return result.ToString().TrimEnd(separator.ToCharArray())
+            ' Only the final separator is removed, so an item keeps its own trailing characters.
+            ' Example: items "a" and "b," joined with ", " give "a, b,".
+            If result.Length > 0 Then result.Length -= separator.Length
+            Return result.ToString()
         End Function
 
         ''' <summary>
@@ -104,7 +104,8 @@ Namespace Tools
                 End If
             End While
 
-            Return result.ToString().TrimEnd(separator.ToCharArray())
+            If result.Length > 0 Then result.Length -= separator.Length
+            Return result.ToString()
         End Function
 
         ''' <summary>
