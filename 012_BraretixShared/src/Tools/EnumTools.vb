@@ -158,15 +158,15 @@ Namespace Tools
         ''' <remarks></remarks>
         Public Shared Function ContainsAllFlagsOf(ByVal enumToCompare As [Enum], ByVal flagsToBeInEnum As [Enum]) _
             As Boolean
-            ' Every defined value whose bits all lie inside flagsToBeInEnum must share at least
-            ' one bit with enumToCompare. With A = 1, B = 2, C = 4, looking for A Or B (3) in A Or
-            ' C (5) fails on B, because 2 And 5 is 0.
+            ' Every nonzero defined value whose bits all lie inside flagsToBeInEnum must share at
+            ' least one bit with enumToCompare; a zero member such as None is skipped. With A = 1,
+            ' B = 2, C = 4, looking for A Or B (3) in A Or C (5) fails on B, because 2 And 5 is 0.
             Dim availableFlags As Array = [Enum].GetValues(enumToCompare.GetType())
             Dim hasFlagsValue As Long = Convert.ToInt64(enumToCompare)
             Dim flagsValueToLookFor As Long = Convert.ToInt64(flagsToBeInEnum)
             For Each currentAvailableFlagsValue As Object In availableFlags
                 Dim currentAvailableFlags As Long = Convert.ToInt64(currentAvailableFlagsValue)
-                If (currentAvailableFlags And flagsValueToLookFor) = currentAvailableFlags Then
+                If currentAvailableFlags <> 0 AndAlso (currentAvailableFlags And flagsValueToLookFor) = currentAvailableFlags Then
                     If (currentAvailableFlags And hasFlagsValue) = 0 Then
                         Return False
                     End If
