@@ -44,6 +44,9 @@ Namespace Tools
         'This function returns the current process's handle.
         Private Declare Function GetCurrentProcess Lib "kernel32" () As IntPtr
 
+        'This function closes an open object handle.
+        Private Declare Function CloseHandle Lib "kernel32" (ByVal hObject As IntPtr) As Integer
+
         'This function receives the processes handle and returns the process's current token.
         Private Declare Function OpenProcessToken Lib "advapi32" (ByVal ProcessHandle As IntPtr, _
                                                                   ByVal DesiredAccess As Integer, _
@@ -149,6 +152,9 @@ Namespace Tools
                                       System.Runtime.InteropServices.Marshal.SizeOf(tldpWithoutChange), _
                                       tldpWithoutChange, _
                                       intBufNeeded)
+                If tokenHandle <> IntPtr.Zero Then
+                    CloseHandle(tokenHandle)
+                End If
             End If
 
             ' Without EwxForce, applications can ask the user to save first. With it, they are
