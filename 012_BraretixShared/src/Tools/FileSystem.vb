@@ -87,11 +87,12 @@ Namespace Tools
                 copiedBasePath = copiedBasePath.Substring(0, index)
                 relativePath &= ".." & directorySeparator
 
-                If fullPath.StartsWith(copiedBasePath, StringComparison.InvariantCultureIgnoreCase) Then
+                If String.Equals(fullPath, copiedBasePath, StringComparison.InvariantCultureIgnoreCase) OrElse _
+                    fullPath.StartsWith(copiedBasePath & directorySeparator, StringComparison.InvariantCultureIgnoreCase) Then
                     If String.Equals(fullPath, copiedBasePath, StringComparison.InvariantCultureIgnoreCase) Then
                         ' fullPath is the ancestor itself, so the result is the ".." run without
                         ' its final separator. For example, c:\top against c:\top\side gives "..".
-                        Return fullPath.Replace(copiedBasePath, relativePath.Substring(0, relativePath.Length - 1))
+                        Return relativePath.Substring(0, relativePath.Length - 1)
                     End If
                     ' Find relative path tracking.
                     Dim pathToReplace As String = copiedBasePath & IIf( _
@@ -130,9 +131,12 @@ Namespace Tools
             End If
 
             ' Forward slashes count as separators, and trailing separators are removed from both
-            ' inputs.
+            ' inputs, except the one after a drive's volume separator, so c:\ stays the root.
             basePath = basePath.Replace("/", directorySeparator)
             basePath = basePath.TrimEnd(directorySeparator)
+            If basePath.EndsWith(System.IO.Path.VolumeSeparatorChar) Then
+                basePath &= directorySeparator
+            End If
 
             relativePath = relativePath.Replace("/", directorySeparator)
             relativePath = relativePath.TrimEnd(directorySeparator)
