@@ -83,7 +83,7 @@ Namespace Tools
             Dim match As Match = Regex.Match(value, _ParseDoublePattern, _
                                              RegexOptions.IgnoreCase Or RegexOptions.Compiled)
 
-            ' Every part of the pattern is optional, so the match always succeeds. The input
+            ' The pattern is anchored, so the match fails when other text remains. The input
             ' counts as a number only when an integer or fraction part was captured.
             If match.Groups("Left").Success OrElse match.Groups("Right").Success Then
                 Return InternalParseDouble(match)
@@ -201,7 +201,7 @@ Namespace Tools
             _GroupSeparator = Globalization.NumberFormatInfo.CurrentInfo.NumberGroupSeparator
 
             ' Construct
-            _ParseDoublePattern = "\s*(?<Sign>\" & _NegativeSignString & "|\" & _PositiveSignString & ")?\s*"
+            _ParseDoublePattern = "^\s*(?<Sign>\" & _NegativeSignString & "|\" & _PositiveSignString & ")?\s*"
             _ParseDoublePattern = _ParseDoublePattern & "(?<Left>(null|nan|inf|" & _NanString & "|" & _InfinityString _
                 & "|[\d\s" & _GroupSeparator & "]+))?\s*"
             _ParseDoublePattern = _ParseDoublePattern & "(?:\.|\,|\" & _DecimalSeparator & ")?\s*"
@@ -210,9 +210,9 @@ Namespace Tools
             _ParseDoublePattern = _ParseDoublePattern & "(?<ExponentSign>\" & _NegativeSignString & "|\" & _
                 _PositiveSignString & ")?\s*"
             _ParseDoublePattern = _ParseDoublePattern & "(?<ExponentLeft>[\d\s" & NumberTools._GroupSeparator & "]+)?\s*"
-            _ParseDoublePattern = _ParseDoublePattern & "(?:\.|\,|" & NumberTools._DecimalSeparator & ")?\s*"
+            _ParseDoublePattern = _ParseDoublePattern & "(?:\.|\,|\" & NumberTools._DecimalSeparator & ")?\s*"
             _ParseDoublePattern = _ParseDoublePattern & "(?<ExponentRight>[\d\s" & NumberTools._GroupSeparator & "]+)?\s*"
-            _ParseDoublePattern = _ParseDoublePattern & ")?\s*"
+            _ParseDoublePattern = _ParseDoublePattern & ")?\s*$"
         End Sub
 
     End Class
