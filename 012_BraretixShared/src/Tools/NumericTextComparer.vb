@@ -72,8 +72,8 @@ Namespace Tools
 
                 ' Digit runs are compared as numbers. When ConsiderZeroPaddingAsPlainText is set,
                 ' a run starting with '0' on either side is compared character by character
-                ' instead. Char.IsDigit also accepts non-ASCII decimal digits.
-                If isNumeric1 AndAlso isNumeric2 AndAlso (Not ConsiderZeroPaddingAsPlainText OrElse numChar1 <> "0"c AndAlso numChar2 <> "0"c) Then
+                ' instead, to its last digit. Char.IsDigit also accepts non-ASCII decimal digits.
+                If isNumeric1 AndAlso isNumeric2 AndAlso (Not ConsiderZeroPaddingAsPlainText OrElse numChar1 <> "0"c AndAlso numChar2 <> "0"c AndAlso (pos1 = 0 OrElse Not Char.IsDigit(text1(pos1 - 1)))) Then
                     Dim numString1 As String = PeekNumericChars(text1, pos1)
                     Dim numString2 As String = PeekNumericChars(text2, pos2)
                     ' Both positions move past their whole digit runs before comparing, so the
