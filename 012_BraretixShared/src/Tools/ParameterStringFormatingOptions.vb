@@ -16,11 +16,12 @@ Namespace Tools
         Private Const ValueParametersOnlyPatternFormat As String = "(?:(?:(?:\s*?){0}(?<QuotedValue>.*?){0}(?:\s*?))|(?:(?:\s*?)(?<UnquotedValue>[^\s].*?)(?:\s*?)))(?:{1}|$)"
         Private Const NamedParametersOnlyPatternFormat As String = "(?:(?:\s*?)(?<Name>[^\s]+?)(?:\s*?){2}(?:(?:(?:\s*?){0}(?<QuotedValue>.*?){0}(?:\s*?))|(?:(?:\s*?)(?<UnquotedValue>[^\s].*?)(?:\s*?))))(?:{1}|$)"
         ''' <summary>
-        ''' The named alternative is tried first and a name may not contain the quote, so a quoted
-        ''' value is not read as a name. With defaults, a=1;"x y";b yields Name a with value 1, then
-        ''' quoted x y, then unquoted b.
+        ''' The named alternative is tried first and a name may not contain the quote or the
+        ''' parameter separator, so a quoted value is not read as a name and a value parameter is
+        ''' not merged into the next name. With defaults, a=1;"x y";b yields Name a with value 1,
+        ''' then quoted x y, then unquoted b, and x;b=2 yields unquoted x, then Name b with value 2.
         ''' </summary>
-        Private Const NamedAndValueParametersPatternFormat As String = "(?:(?:(?:\s*?)(?<Name>[^\s{0}]+?)(?:\s*?){2}(?:(?:(?:\s*?){0}(?<QuotedValue>.*?){0}(?:\s*?))|(?:(?:\s*?)(?<UnquotedValue>[^\s].*?)(?:\s*?))))|(?:(?:(?:\s*?){0}(?<QuotedValue>.*?){0}(?:\s*?))|(?:(?:\s*?)(?<UnquotedValue>[^\s].*?)(?:\s*?))))(?:{1}|$)"
+        Private Const NamedAndValueParametersPatternFormat As String = "(?:(?:(?:\s*?)(?<Name>[^\s{0}{1}]+?)(?:\s*?){2}(?:(?:(?:\s*?){0}(?<QuotedValue>.*?){0}(?:\s*?))|(?:(?:\s*?)(?<UnquotedValue>[^\s].*?)(?:\s*?))))|(?:(?:(?:\s*?){0}(?<QuotedValue>.*?){0}(?:\s*?))|(?:(?:\s*?)(?<UnquotedValue>[^\s].*?)(?:\s*?))))(?:{1}|$)"
 
         Private _Format As ParameterStringFormat
         Private _ParameterSeparator As Char
