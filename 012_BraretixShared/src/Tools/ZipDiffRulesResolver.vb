@@ -28,12 +28,12 @@ Public Class ZipDiffRulesResolver
       result = New ZipDiffRuleCollection()
 
       'Resolve
-      m_ResolvedPath.Add(path, result)
       For Each rule In Me.Rules
          ' Rules are added in list order, so a later single-usage rule replaces an earlier one.
          ' The returned collection is the cached instance, so edits to it affect later lookups.
          If rule.Path.Matches(path) Then result.AddRule(rule)
       Next
+      m_ResolvedPath.Add(path, result)
 
       Return result
    End Function
