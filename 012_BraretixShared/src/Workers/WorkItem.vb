@@ -44,7 +44,7 @@ Public MustInherit Class WorkItem : Implements IDisposable
     Private m_State As WorkItemState = WorkItemState.New
     Public ReadOnly Property StateTimeStamps As ReadOnlyDictionary(Of WorkItemState, DateTime)
         Get
-            SyncLock Me.ExecutionLock
+            SyncLock Me.StateLock
                 ' Returns a snapshot copy, so callers never enumerate the live dictionary while
                 ' SetState writes to it.
                 Return New ReadOnlyDictionary(Of WorkItemState, DateTime)(New Dictionary(Of WorkItemState, DateTime)(m_StateTimeStamps))
@@ -248,7 +248,7 @@ Public MustInherit Class WorkItem : Implements IDisposable
                 Return False
             End If
 
-            Task.Delay(100, Me.CancellationToken).Wait()
+            Task.Delay(100, Me.CancellationToken).GetAwaiter().GetResult()
         Loop
 
         ' Catches cancellation requested between the last poll and the start of execution.
