@@ -277,8 +277,11 @@ Public Class Worker
             End If
 
             UnsubscribeFromWorkItem(item)
+            ReleaseWorkItemExecution(item)
             OnWorkItemRemoved(New WorkItemEventArgs(item))
             RefreshProgress()
+            TryExecutingNextPendingItems()
+            RefreshState()
 
             Return True
         End SyncLock
