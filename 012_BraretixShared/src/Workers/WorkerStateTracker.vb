@@ -101,7 +101,8 @@ Public Class WorkerStateTracker
 
         ' CancellationToken.None can never fire, so no registration is made.
         If (cancellationToken <> CancellationToken.None) Then
-            cancellationToken.Register(Sub() tracker.Cancel())
+            Dim registration As CancellationTokenRegistration = cancellationToken.Register(Sub() tracker.Cancel())
+            tracker.Task.ContinueWith(Sub() registration.Dispose())
         End If
         Return tracker.Task
     End Function
