@@ -69,8 +69,14 @@ Namespace Xml
         value = XmlTools.GetAttributeValue("Value", settingNode)
 
         ' A missing or empty Key attribute skips the entry, and a missing Value is stored as "". A
-        ' duplicate key makes Add throw ArgumentException, and the entries added before it remain.
-        If key <> String.Empty Then m_Settings.Add(key, value)
+        ' duplicate key fails the load and leaves the manager empty.
+        If key <> String.Empty Then
+          If m_Settings.ContainsKey(key) Then
+            m_Settings.Clear()
+            Return False
+          End If
+          m_Settings.Add(key, value)
+        End If
       Next
 
       Return True
