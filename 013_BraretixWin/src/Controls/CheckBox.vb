@@ -114,7 +114,9 @@ Namespace Controls
     ''' </summary>
     Private Sub CheckBox_SystemColorsChanged(ByVal sender As Object, ByVal e As EventArgs) _
       Handles Me.SystemColorsChanged
-      Me.AjustVisualStyleColor()
+      If m_UseGroupBoxForeColor Then
+        Me.AjustVisualStyleColor()
+      End If
     End Sub
 
 
