@@ -94,6 +94,7 @@ Public Class ListView
     Private m_TextLinkCoordinates As New List(Of TextLinkCoordinate)
 
     Private m_IComparer As IComparer = Nothing
+    Private m_UpdateDepth As Integer
 
     <Category("Braretix")> _
     <Description("Defines whether the double clicked item is automatically checked (default windows behavior).")> _
@@ -600,13 +601,16 @@ Public Class ListView
     ''' </summary>
     Public Shadows Sub BeginUpdate()
         MyBase.BeginUpdate()
-        m_IComparer = MyBase.ListViewItemSorter
+        If m_UpdateDepth = 0 Then m_IComparer = MyBase.ListViewItemSorter
+        m_UpdateDepth += 1
         MyBase.ListViewItemSorter = Nothing
     End Sub
 
     Public Shadows Sub EndUpdate()
-        ' Setting the sorter back makes the base control sort the list once.
-        MyBase.ListViewItemSorter = m_IComparer
+        ' Setting the sorter back makes the base control sort the list once, when the outermost
+        ' update ends.
+        If m_UpdateDepth > 0 Then m_UpdateDepth -= 1
+        If m_UpdateDepth = 0 Then MyBase.ListViewItemSorter = m_IComparer
         MyBase.EndUpdate()
     End Sub
 End Class
