@@ -68,11 +68,11 @@ Public Class ListViewSorter
         ' A missing value sorts before present ones in ascending order and after them in
         ' descending order. The comparisons are late bound and follow VB's rules for the runtime
         ' types.
-        If Obj1 = Nothing And Obj2 <> Nothing Then
+        If Obj1 Is Nothing AndAlso Obj2 IsNot Nothing Then
             Return CInt(IIf(m_SortOrder = ColumnSortOrder.Ascending, -1, 1))
-        ElseIf Obj1 <> Nothing AndAlso Obj2 = Nothing Then
+        ElseIf Obj1 IsNot Nothing AndAlso Obj2 Is Nothing Then
             Return CInt(IIf(m_SortOrder = ColumnSortOrder.Ascending, 1, -1))
-        ElseIf Obj1 = Nothing AndAlso Obj2 = Nothing Then
+        ElseIf Obj1 Is Nothing AndAlso Obj2 Is Nothing Then
             Return 0
         ElseIf Obj1 > Obj2 Then
             Return CInt(IIf(m_SortOrder = ColumnSortOrder.Ascending, 1, -1))
