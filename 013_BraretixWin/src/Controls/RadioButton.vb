@@ -6,6 +6,7 @@ Namespace Controls
         Inherits System.Windows.Forms.RadioButton
         Private m_ReadOnly As Boolean = False
         Private m_Locked As Boolean
+        Private m_AutoCheck As Boolean = True
         ''' <summary>
         ''' Determines wether the Checked property can be changed on this RadioButton.
         ''' </summary>
@@ -19,6 +20,12 @@ Namespace Controls
                 Return m_ReadOnly
             End Get
             Set(value As Boolean)
+                If value AndAlso Not m_ReadOnly Then
+                    m_AutoCheck = AutoCheck
+                    AutoCheck = False
+                ElseIf Not value AndAlso m_ReadOnly Then
+                    AutoCheck = m_AutoCheck
+                End If
                 m_ReadOnly = value
             End Set
         End Property
