@@ -117,6 +117,7 @@ Namespace Controls
                 g.DrawImage(metafile, layoutArea)
                 g.Restore(gState)
                 g.Clip = old
+                old.Dispose()
             End Using
         End Sub
 
