@@ -146,6 +146,7 @@ Namespace Controls
 
         Private Sub OnPrintDocumentEndPrint(sender As Object, e As PrintEventArgs)
             'Prevent further printing
+            SendMessage(m_TextBox.Handle, EM_FORMATRANGE, IntPtr.Zero, IntPtr.Zero)
             RemoveHandler m_Document.PrintPage, AddressOf OnPrintDocumentPrintPage
             RemoveHandler m_Document.EndPrint, AddressOf OnPrintDocumentEndPrint
         End Sub
