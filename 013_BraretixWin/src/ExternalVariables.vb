@@ -64,7 +64,7 @@ Public Class ExternalVariables
             Return Me.m_Source(key)
         End Get
         Set(value As Object)
-            Me.m_Source.Add(key, value)
+            Me.m_Source(key) = value
         End Set
     End Property
 
