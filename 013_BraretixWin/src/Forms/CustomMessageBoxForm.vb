@@ -160,6 +160,12 @@ Public Class CustomMessageBoxForm
         e.Cancel = (Me.DialogResult = DialogResult.None)
     End Sub
 
+    Private Sub OnFormClosed(sender As Object, e As FormClosedEventArgs) Handles Me.FormClosed
+        Dim img As Image = Me.pbIcon.Image
+        Me.pbIcon.Image = Nothing
+        img?.Dispose()
+    End Sub
+
     Private Sub OnAnswerClick(sender As Object, e As EventArgs) Handles btnAnswer1.Click, btnAnswer2.Click, btnAnswer3.Click
         ' Tag holds the chosen answer's DialogResult; hidden buttons hold None.
         Me.DialogResult = CType(sender.Tag, DialogResult)
