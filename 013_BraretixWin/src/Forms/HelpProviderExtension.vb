@@ -123,9 +123,10 @@ Namespace Forms
         ''' <remarks></remarks>
         Public Overrides Sub SetShowHelp(ByVal ctl As System.Windows.Forms.Control, ByVal value As Boolean)
             ' Only forms are handled, and the base SetShowHelp is never called. A value of False
-            ' removes nothing, and each call with True attaches another pair of handlers, so help
-            ' opens once per pair.
+            ' removes the handlers, and a call with True leaves exactly one pair attached.
             If TypeOf (ctl) Is Form Then
+                RemoveHandler ctl.FindForm().HelpButtonClicked, AddressOf Me.ShowHelpHandler
+                RemoveHandler ctl.HelpRequested, AddressOf ShowHelpHandler2
                 If value Then
                     AddHandler ctl.FindForm().HelpButtonClicked, AddressOf Me.ShowHelpHandler
                     AddHandler ctl.HelpRequested, AddressOf ShowHelpHandler2
@@ -270,7 +271,7 @@ Namespace Forms
             Dim valueNumber As Integer
             ' When several names share a number, the first one found wins. If nothing matches, the
             ' base converter returns the number as text.
-            If destinationType Is GetType(String) AndAlso Integer.TryParse(value, valueNumber) Then
+            If destinationType Is GetType(String) AndAlso m_ContextValues IsNot Nothing AndAlso Integer.TryParse(value, valueNumber) Then
                 For Each item As KeyValuePair(Of String, Integer) In m_ContextValues
                     If item.Value = value Then
                         Return item.Key
