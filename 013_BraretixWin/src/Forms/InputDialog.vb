@@ -207,16 +207,20 @@ Public Class InputDialog
             ' Numerical values
             If newDoubleValue < MinimumValue OrElse newDoubleValue > MaximumValue Then
                 errorMessage = String.Format("The value must be between {0} and {1}", MinimumValue, MaximumValue)
-            ElseIf (Not AcceptNull AndAlso Single.IsNaN(CSng(newDoubleValue))) OrElse Single.IsInfinity(CSng(newDoubleValue)) Then
+            ElseIf Not AcceptNull AndAlso (Single.IsNaN(CSng(newDoubleValue)) OrElse Single.IsInfinity(CSng(newDoubleValue))) Then
                 ' The value is checked as a Single, so a Double beyond the Single range, such as
-                ' 1E+39, becomes infinite and is rejected even though it parsed. Infinity is
-                ' rejected whatever AcceptNull is. NaN is allowed only when AcceptNull is True.
+                ' 1E+39, becomes infinite and is rejected unless AcceptNull is True, even though it
+                ' parsed. Infinity and NaN are allowed only when AcceptNull is True.
                 errorMessage = String.Format("The value ""{0}"" is invalid", txtInput.Text)
             Else
                 ' For integer types the Double is rounded to the nearest even number on ties, so
                 ' 2.5 gives 2 and 3.5 gives 4. DataValue changes only on valid input, so it always
                 ' holds the last value that passed.
-                m_DataValue = Convert.ChangeType(newDoubleValue, DataType)
+                Try
+                    m_DataValue = Convert.ChangeType(newDoubleValue, DataType)
+                Catch ex As OverflowException
+                    errorMessage = String.Format("The value ""{0}"" is invalid", txtInput.Text)
+                End Try
             End If
         Else
             ' Invalid input for the given data type
