@@ -117,9 +117,9 @@ Public Class MessageBoxYesNoCustom
     End Sub
 
     Private Sub MessageBoxYesNoIgnore_FormClosed(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.FormClosed
-        ' A result already set by a button is kept; only a None result is replaced by
-        ' CancelResult.
-        If DialogResult = System.Windows.Forms.DialogResult.None Then
+        ' A result already set by a button is kept; only a None or Cancel result (the close box
+        ' on a modal dialog sets Cancel) is replaced by CancelResult.
+        If DialogResult = System.Windows.Forms.DialogResult.None OrElse DialogResult = System.Windows.Forms.DialogResult.Cancel Then
             DialogResult = CancelResult
         End If
     End Sub
