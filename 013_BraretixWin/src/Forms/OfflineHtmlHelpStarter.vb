@@ -50,8 +50,8 @@ Namespace Forms
                                                 ApplicationInformation.CompanyName, ApplicationInformation.ApplicationName, helpTopicFileName)
 
             ' Any earlier extraction is deleted first so stale topics never remain. Only
-            ' FileNotFoundException escapes. Other extraction errors are swallowed and surface
-            ' through the folder check below.
+            ' FileNotFoundException escapes. Other delete or extraction errors are reported as
+            ' ArgumentException.
             Try
                 If Directory.Exists(extractFolderPath) Then
                     Directory.Delete(extractFolderPath, True)
@@ -61,7 +61,7 @@ Namespace Forms
             Catch ex As FileNotFoundException
                 Throw
             Catch ex As Exception
-
+                Throw New ArgumentException("Unzip of offline HTML help file failed", ex)
             End Try
 
             If Not Directory.Exists(extractFolderPath) Then
