@@ -71,7 +71,9 @@ Namespace Forms
 
         Protected Overridable Function OpenHelpTopic(helpTopicFilename As String) As Integer
             Dim helpProcess As Process = Process.Start(helpTopicFilename)
-            Return helpProcess.Id
+            ' A browser already running shows the page in its own process and Start returns
+            ' Nothing; the help is shown all the same, so a value above the error codes is returned.
+            Return If(helpProcess Is Nothing, 1, helpProcess.Id)
         End Function
 
         Public Shared Function IsValidUrl(input As String) As Boolean
