@@ -105,9 +105,9 @@ Public Class SystemMenuManager
         DeleteMenu(Me.m_SystemMenuHandle, e.Element.SystemMenuId, SystemMenuReferenceByCommand)
 
         If Me.Commands.Count = 0 Then
-            ' The separator is removed at WindowCloseSeparatorMenuDefaultPosition, so it only goes
+            ' The separator is removed at the start position, so it only goes
             ' once the last command has been removed.
-            DeleteMenu(Me.m_SystemMenuHandle, WindowCloseSeparatorMenuDefaultPosition, SystemMenuReferenceByPosition)
+            DeleteMenu(Me.m_SystemMenuHandle, Me.m_CustomCommandsMenuItemInsertPosition - 2, SystemMenuReferenceByPosition)
             Me.m_CustomCommandsMenuItemInsertPosition -= 1
         End If
 
