@@ -474,6 +474,8 @@ Namespace Graphics.TrendLog
 					Tools.Manager.Dispose(Me.Brush)
 					Tools.Manager.Dispose(Me.LineBrush)
 					Tools.Manager.Dispose(Me.ScrollbarRegion)
+					Tools.Manager.Dispose(Me.AxisRegion)
+					Tools.Manager.Dispose(Me.DisplayNameRegion)
 					Tools.Manager.Dispose(Me.MappingInfo)
 					Me.Series.Clear()
 					If Me.Format IsNot Nothing Then
@@ -508,11 +510,10 @@ Namespace Graphics.TrendLog
 		''' Retire les gestionnaires d'?v?nements.
 		''' </summary>
 		Private Sub RemoveHandlers()
-			If Me.ScrollBar Is Nothing Then
-				Return
+			If Me.ScrollBar IsNot Nothing Then
+				RemoveHandler Me.ScrollBar.Scroll, AddressOf ScrollBarScroll
+				RemoveHandler Me.ScrollBar.ValueChanged, AddressOf ScrollBarValueChanged
 			End If
-			RemoveHandler Me.ScrollBar.Scroll, AddressOf ScrollBarScroll
-			RemoveHandler Me.ScrollBar.ValueChanged, AddressOf ScrollBarValueChanged
 			RemoveHandler Owner.PropertyChanged, AddressOf OnReceivingPropertyChanged
 			If Me.MappingInfo IsNot Nothing Then
 				RemoveHandler Me.MappingInfo.PropertyChanged, AddressOf OnReceivingPropertyChanged
@@ -817,7 +818,7 @@ Namespace Graphics.TrendLog
 		''' </summary>
 		Protected Overridable Sub UpdateSetpValue(reference As Single)
 			Dim value As Single = Settings.StepValue
-			If value = Single.NaN OrElse value = Single.NegativeInfinity OrElse value = Single.PositiveInfinity Then
+			If Single.IsNaN(value) OrElse Single.IsInfinity(value) Then
 				Return
 			End If
 			Dim targetStepDistance As Single = Abs(MappingInfo.SourceToTarget(Settings.StepValue) - MappingInfo.SourceToTarget(0))
@@ -1002,10 +1003,10 @@ Namespace Graphics.TrendLog
 		Public Shared Function GetFormatedValue(value As Single, precision As Single, defaultFormat As String) As String
 			If precision > 0 Then
 				Dim absoluteValue As Single = Abs(value)
-				' Scientific notation only when the value is above 1,000,000 and also above
+				' Scientific notation only when the magnitude is above 1,000,000 and also above
 				' 10^(precision + 1). Example: precision 2, 2,500,000 gives "2.50e+6". Precision
 				' is put into the format text as is, so it has to be a whole number.
-				If absoluteValue > 10 ^ (precision + 1) AndAlso value > 1000000 Then
+				If absoluteValue > 10 ^ (precision + 1) AndAlso absoluteValue > 1000000 Then
 					Return value.ToString($"0.{New String("0"c, CInt(precision))}e+0")
 				Else
 					Return value.ToString($"F{precision}")
