@@ -54,7 +54,7 @@ Namespace Graphics.TrendLog
             Dim axisbounds As New RectangleF(0, 0, Owner.Control.Width, Owner.TargetBounds.Height)
             ' The clip stays on g after Paint returns. Drawing that follows is limited to the
             ' control width and target height until the caller resets it.
-            g.Clip = New Region(axisbounds)
+            g.SetClip(axisbounds)
             Owner.VerticalAxis.Paint(g, Owner.MultipleVerticalAxisPaint, True)
 
         End Sub
