@@ -29,7 +29,7 @@ Public Enum LiveColorSet
     <EnumItemAttribute(KnownColor.OrangeRed, "Orange Red")>
     OrangeRed = 1
 
-    <EnumItemAttribute(KnownColor.OrangeRed, "Coral")>
+    <EnumItemAttribute(KnownColor.Coral, "Coral")>
     Coral = 2
 
     <EnumItemAttribute(KnownColor.Chocolate, "Chocolate")>
