@@ -116,6 +116,8 @@ Public Class DataPointCollection
             insertIndex = GetInsertIndex(item.X, 0, Items.Count - 1) + 1
         End If
         If insertIndex > 0 AndAlso Items(insertIndex - 1).X = item.X Then
+            If Not NoRelationship AndAlso item.Previous IsNot Nothing Then item.Previous.Next = item.Next
+            If Not NoRelationship AndAlso item.Next IsNot Nothing Then item.Next.Previous = item.Previous
             Return
         End If
         Items.Insert(insertIndex, item)
@@ -159,6 +161,8 @@ Public Class DataPointCollection
             End If
             pt = pt.Previous
         End While
+        item.Next = pt.Next
+        If pt.Next IsNot Nothing Then pt.Next.Previous = item
         pt.Next = item
         item.Previous = pt
     End Sub
