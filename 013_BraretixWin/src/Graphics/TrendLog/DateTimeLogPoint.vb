@@ -141,7 +141,7 @@ Namespace Graphics.TrendLog
         Case "dd"
           Return GetRegionalDualFormat("s"c, "m"c, "H"c)
         Case "MM"
-          Return GetRegionalDualFormat("s"c, "m"c, "H"c, "M"c)
+          Return GetRegionalDualFormat("s"c, "m"c, "H"c, "M"c, "d"c)
         Case Else
           Return String.Empty
       End Select
