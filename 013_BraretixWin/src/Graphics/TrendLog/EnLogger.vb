@@ -51,7 +51,7 @@ Namespace Graphics.TrendLog
             Region.Union(New Rectangle(CInt(position.X), CInt(position.Y - 4 - 2), CInt(length), 12))
             ' These are the top and bottom of the grip lines (Top+2 to Top+6) and the thumb's
             ' centre x.
-            Dim values() As Single = {Bounds.Top + 2, Bounds.Top + 4 + 2, Bounds.Left + (length / 2) + IIf(SelectedOnMouseDown, 1, 0)}
+            Dim values() As Single = {Bounds.Top + 2, Bounds.Top + 4 + 2, Bounds.Left + (length / 2)}
 
             Using brush As New LinearGradientBrush(Bounds, GetGradientColor(), Axis.Color, LinearGradientMode.Vertical)
                 g.FillRectangle(brush, Bounds)
