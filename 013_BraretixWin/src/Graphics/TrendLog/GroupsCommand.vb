@@ -24,9 +24,9 @@ Namespace Graphics.TrendLog
         ''' </summary>
         ''' <remarks></remarks>
         Public Overrides Sub Undo()
-            ' Undo runs the items in the same order as Do, not in reverse.
-            For Each item In Items
-                item.Undo()
+            ' Undo runs the items in the reverse order of Do.
+            For i As Integer = Items.Count - 1 To 0 Step -1
+                Items(i).Undo()
             Next
         End Sub
 
