@@ -162,7 +162,7 @@ Namespace Graphics.TrendLog
                 Dim limitLocation As Single = SourceStartValue + MappingInfo.TargetToSourceLength(targetExcess) - GetZoomLocation()
                 ' Caps the shift at limitLocation, the start that puts the last logged value at
                 ' the right edge. For example, location 100, value 10 and limit 105 return 5.
-                If limitLocation < MappingInfo.SourceLocation + value Then Return Math.Min(MappingInfo.SourceLocation + value - limitLocation, value)
+                If limitLocation < MappingInfo.SourceLocation + value Then Return Math.Min(limitLocation - MappingInfo.SourceLocation, value)
             End If
             Return value
         End Function
