@@ -70,13 +70,13 @@ Public Class LegendInfo
                 If Owner.DrawSeriesPoint Then
                     ' These are the series' own drawing pens, so their widths are forced to 1 for
                     ' the legend sample and then restored.
-                    Dim cachePointPatternWidth As Integer = m_Series.PointPen.Width
+                    Dim cachePointPatternWidth As Single = m_Series.PointPen.Width
                     m_Series.PointPen.Width = 1
                     Manager.DrawPointPattern(g, New PointF(legendRectangle.Location.X + 2, legendRectangle.Location.Y + legendRectangle.Height / 2), 1, m_Series.PointPattern, m_Series.PointPen, Owner.BackColorBrush)
                     m_Series.PointPen.Width = cachePointPatternWidth
                 End If
 
-                Dim cacheLineWidth As Integer = m_Series.Pen.Width
+                Dim cacheLineWidth As Single = m_Series.Pen.Width
                 m_Series.Pen.Width = 1
                 g.DrawLine(m_Series.Pen, New PointF(rectShape.X - lineWidth - 4, rectShape.Y + rectShape.Height / 2), New PointF(rectShape.X - 4, rectShape.Y + rectShape.Height / 2))
                 m_Series.Pen.Width = cacheLineWidth
