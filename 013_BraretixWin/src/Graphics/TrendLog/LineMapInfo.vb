@@ -533,12 +533,13 @@ Namespace Graphics.TrendLog
             If AxisOwner.Maximum.Equals(Single.MinValue) Then
                 Exit Sub
             End If
-            ' When series start at the left, the view start is pinned to the axis minimum.
-            ' Example: with Minimum 0 and Maximum 100, SourceLocation 5 becomes 0.
+            ' When series start at the left, the view start is pinned to the axis minimum only
+            ' when the view runs past the maximum. Example: with Minimum 0, Maximum 100 and
+            ' SourceLength 50, SourceLocation 5 stays, while SourceLocation 60 becomes 0.
             If Owner.StartSeriesAtLeft Then
                 Dim location As Single = SourceLocation
                 'The location of the chart is between the min and max values of the axis, no need to adjust the scroll
-                If location > AxisOwner.Minimum Then
+                If location > AxisOwner.Minimum AndAlso location + SourceLength > AxisOwner.Maximum Then
                     SourceLocation = AxisOwner.Minimum
                 ElseIf location < AxisOwner.Minimum Then
                     'Zoom out, to adjust scroll of axis
