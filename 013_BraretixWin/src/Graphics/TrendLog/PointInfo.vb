@@ -40,6 +40,7 @@ Namespace Graphics.TrendLog
     #Region " Constructors "
     Public Sub New(ByVal owner As Series, ByVal x As Single, ByVal y As Single, ByVal name As String, ByVal description As String, ByVal original As LogPoint, ByVal targetPoint As PointF)
       MyBase.New(x, y)
+      Me.Owner = owner
       Me.Name = name
       Me.Description = description
       Me.Original = original
