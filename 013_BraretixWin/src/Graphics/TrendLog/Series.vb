@@ -620,7 +620,7 @@ Namespace Graphics.TrendLog
 
                 If (item.Next IsNot Nothing) AndAlso (Not item.Next.Invalid) AndAlso
                    (item.Previous IsNot Nothing) AndAlso (Not item.Previous.Invalid) Then
-                    Return New PointF(l_xValue, (item.Next.Y + item.Previous.Y) / 2)
+                    Return New PointF(l_xValue, Me.VerticalAxis.MappingInfo.SourceToTarget((item.Next.Y + item.Previous.Y) / 2))
                 End If
 
                 Return PointF.Empty
@@ -871,7 +871,7 @@ Namespace Graphics.TrendLog
 
             If rect.IsEmpty Then Return Nothing
 
-            Dim transPoint As Single = rect.Y + rect.Height \ 2
+            Dim transPoint As Single = rect.Y + rect.Height / 2
             Dim values() As String = VerticalAxis.GetValueName(MappingInfo.VerticalTargetToSource(transPoint))
             Return New PointInfo(Me, x, transPoint, values(0), Me.DisplayName, Nothing, New PointF(x, y))
         End Function
@@ -956,14 +956,14 @@ Namespace Graphics.TrendLog
         End Sub
 
         ''' <summary>
-        ''' Tolerance for matching the mouse X to a sample. Example: Maximum 100, Minimum 0 and 9
+        ''' Tolerance for matching the mouse X to a sample. Example: horizontal axis Maximum 100, Minimum 0 and 9
         ''' samples in total give 10. Held and invalid samples count too. With fewer than 2 samples
         ''' the tolerance is at least the source width of 20 target units. With none, the bounds
         ''' still hold their start values, so the ratio is negative and that floor is what is used.
         ''' </summary>
         Protected Function GetRelationBound() As Single
             Dim l_Count As Integer = Me.Count + Me.InvalidItems.Count + ReceivedLogPointsWhilePausing.Count
-            Dim bound As Single = (Me.Maximum - Me.Minimum) / (l_Count + 1)
+            Dim bound As Single = (Me.HorizontalAxis.Maximum - Me.HorizontalAxis.Minimum) / (l_Count + 1)
 
             If l_Count < 2 Then
                 bound = Math.Max(Me.HorizontalAxis.MappingInfo.TargetToSourceLength(20), bound)
@@ -1179,7 +1179,7 @@ Namespace Graphics.TrendLog
                         PausingPointsExpired = True
 
                         For iIndex As Integer = 0 To ReceivedLogPointsWhilePausing.Count - Me.MaximumCount - 1
-                            lRemovedElements.Add(Me(iIndex))
+                            lRemovedElements.Add(ReceivedLogPointsWhilePausing(iIndex))
                         Next
 
                         For Each item As LogPoint In lRemovedElements
