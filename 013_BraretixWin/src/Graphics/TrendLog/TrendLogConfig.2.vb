@@ -201,7 +201,7 @@ Namespace Graphics.TrendLog
         Private Function GetConfigNodeForReading(ByVal doc As XmlDocument, ByVal groupName As String) As XmlElement
             ' Counts come from the current lists, so those lists must be filled before a lookup. A
             ' stored group with the same name but other counts is never matched.
-            Dim query As String = String.Format("//Group[@name = '{0}' and @seriesCount = '{1}' and @axisCount = '{2}']", groupName, Me.SeriesConfigs.Count, Me.AxisConfigs.Count)
+            Dim query As String = String.Format("//Group[@seriesCount = '{0}' and @axisCount = '{1}']", Me.SeriesConfigs.Count, Me.AxisConfigs.Count)
             Dim results As XmlNodeList = doc.SelectNodes(query)
 
             Dim matchedNode As XmlElement = Nothing
@@ -213,7 +213,8 @@ Namespace Graphics.TrendLog
             ' Among several candidates, the first in document order whose series and axis names
             ' all occur in the current lists wins.
             For Each nodeFromQuery As XmlElement In results
-                If (IsNameCompatible(Of SeriesConfig)(nodeFromQuery.SelectNodes("SeriesConfigs/Series"), Me.SeriesConfigs)) AndAlso _
+                If nodeFromQuery.HasAttribute("name") AndAlso String.Equals(nodeFromQuery.GetAttribute("name"), If(groupName, String.Empty), StringComparison.Ordinal) AndAlso _
+                    (IsNameCompatible(Of SeriesConfig)(nodeFromQuery.SelectNodes("SeriesConfigs/Series"), Me.SeriesConfigs)) AndAlso _
                     IsNameCompatible(Of AxisConfig)(nodeFromQuery.SelectNodes("AxisConfigs/Axis"), Me.AxisConfigs) Then
                     matchedNode = nodeFromQuery
                     Exit For
