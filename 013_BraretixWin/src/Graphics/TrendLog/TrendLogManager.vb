@@ -559,6 +559,9 @@ Namespace Graphics.TrendLog
                     Tools.Manager.Dispose(MouseMoveBrush)
                     Tools.Manager.Dispose(SeriesRegion)
                     Tools.Manager.Dispose(MenuManager)
+                    Tools.Manager.Dispose(m_Image)
+                    Tools.Manager.Dispose(m_ToolTip)
+                    Tools.Manager.Dispose(PaintTimer)
 
                     ' Only Icon and Bitmap entries are disposed. Other cached objects are just
                     ' dropped.
@@ -1188,8 +1191,8 @@ Namespace Graphics.TrendLog
 
             Dim sourceBounds As RectangleF = TargetBounds
 
-            ' An empty size keeps the current bitmap and bounds.
-            If (Control.Size.IsEmpty) Then Return
+            ' A size with a zero dimension keeps the current bitmap and bounds.
+            If (Control.Size.Width <= 0 OrElse Control.Size.Height <= 0) Then Return
 
             Image = New Bitmap(Control.Size.Width, Control.Size.Height)
 
