@@ -19,9 +19,9 @@ Namespace Graphics.TrendLog
 
 			Me.Region.MakeEmpty()
 
-			' The bar sits above the axis location by Value * Ratio pixels. Example: Value 100 and
-			' Ratio 0.444 put it about 44 pixels up.
-			Dim ptBounds As PointF = Me.Axis.Location - New SizeF(0, Me.Value * Me.Ratio)
+			' The bar sits below the top of the axis by Value * Ratio pixels, since values grow
+			' downward. Example: Value 100 and Ratio 0.444 put it about 44 pixels down.
+			Dim ptBounds As PointF = Me.Axis.Location + New SizeF(0, Me.Value * Me.Ratio)
 			Dim barLength As Single = Me.Length + IIf(Me.SelectedOnMouseDown, 2, 0)
 			' The bar is 8 pixels wide, centred on the axis line. While pressed it grows 2 pixels
 			' longer.
