@@ -102,9 +102,9 @@ Namespace JavaScript.Editor
                 Me.m_FlatKey = "." & parent.Name & Me.m_FlatKey
                 ' With parent "a" and Name "b" the key becomes "a.b". A root without a name only
                 ' adds a leading dot, which is trimmed.
-                Me.m_FlatKey = StringHelper.TrimCharactersLeft(Me.m_FlatKey, New Char() {"."c})
+                Dim key As String = StringHelper.TrimCharactersLeft(Me.m_FlatKey, New Char() {"."c})
                 ' Add throws when two descendants share the same dotted path.
-                parent.FlatList.Add(Me.m_FlatKey, Me)
+                parent.FlatList.Add(key, Me)
                 parent = parent.Parent
             End While
         End Sub
