@@ -6,7 +6,7 @@ Imports ActiproSoftware.Text
 Namespace JavaScript.Language
 	
 	''' <summary>Represents data that resulted from a JavaScript parse.</summary>
-	Public Class JavaScriptParseData
+	Partial Public Class JavaScriptParseData
 		    Inherits List(Of JavaScriptToken)
 		    Implements IParseData
 		
