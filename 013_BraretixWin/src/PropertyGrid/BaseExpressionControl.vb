@@ -394,8 +394,15 @@ Public Class BaseExpressionControl
                 TextValue.PreviewKeyDown
 
         Select Case e.KeyValue
-            Case Keys.Enter, Keys.Tab
+            Case Keys.Enter
                 CommitChanges(True)
+
+            Case Keys.Tab
+                ' While the completion list is open, Tab goes to the completion and does not
+                ' commit.
+                If sender IsNot JavaScriptEditor1 OrElse Not JavaScriptEditor1.CompletionSession.IsOpen Then
+                    CommitChanges(True)
+                End If
 
             Case Keys.Escape
                 CommitChanges(False)
