@@ -46,9 +46,8 @@ Public Class BaseExpressionLook
 
     Public Overrides Sub OnDraw(ByVal graphics As System.Drawing.Graphics, ByVal valueRect As System.Drawing.Rectangle, ByVal textColor As System.Drawing.Color, ByVal propEnum As VisualHint.SmartPropertyGrid.PropertyEnumerator, ByVal drawAnotherString As String, ByVal multipleTexts As Boolean, ByVal drawValueIn As VisualHint.SmartPropertyGrid.PropertyValue.DrawValueIn)
 
-        ' Reading this throws when the property has neither expression nor value. The image is
-        ' replaced before use.
-        Dim img As Bitmap = Me.DisplayModeImage
+        ' The image is assigned below before use.
+        Dim img As Bitmap = Nothing
         Dim str As String = Me.DisplayString
         Dim sizeF As SizeF = graphics.MeasureString(str, Me.m_Grid.Font)
         Dim solidBrush As SolidBrush = New SolidBrush(Me.m_Grid.GridBackColor)
@@ -73,7 +72,7 @@ Public Class BaseExpressionLook
         graphics.DrawString(str, Me.m_Grid.Font, solidBrush2, New Point(valueRect2.Left, valueRect2.Top))
 
         'build up mode image on right
-        If Not Me.ExpressionProperty.Expression Is Nothing AndAlso Me.ExpressionProperty.IsExpressionInError Then
+        If Not Me.ExpressionProperty Is Nothing AndAlso Not Me.ExpressionProperty.Expression Is Nothing AndAlso Me.ExpressionProperty.IsExpressionInError Then
             img = My.Resources.ModeError
             valueRect2 = New Rectangle(valueRect.Right - img.Width - My.Resources.HasExpression.Width - 7, valueRect.Top, img.Width + 4, valueRect.Height)
             graphics.FillRectangle(solidBrush, valueRect2)
@@ -94,6 +93,8 @@ Public Class BaseExpressionLook
 
         valueRect2 = New Rectangle(valueRect.Right - img.Width - 4, CInt(CDbl(valueRect.Top) + CDbl(valueRect.Height - CDbl(img.Height)) * 0.5), img.Width, img.Height)
         graphics.DrawImage(img, valueRect2)
+        solidBrush.Dispose()
+        solidBrush2.Dispose()
     End Sub
 
     Public Overrides ReadOnly Property DisplayString() As String
