@@ -140,7 +140,7 @@ Namespace PropertyGrid
   Private Sub DropDownButton_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles DropDownButton.Paint
     ' The button is drawn from m_ComboBoxState, not its own look, so MouseDown and MouseUp control
     ' the pressed appearance.
-    ComboBoxRenderer.DrawDropDownButton(e.Graphics, e.ClipRectangle, Me.m_ComboBoxState)
+    ComboBoxRenderer.DrawDropDownButton(e.Graphics, Me.DropDownButton.ClientRectangle, Me.m_ComboBoxState)
   End Sub
 
   Private Sub DropDownButton_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles DropDownButton.MouseDown
@@ -306,7 +306,7 @@ Namespace PropertyGrid
 		Private Sub PositionDropDownHolder()
 			Dim p As Point = Me.m_Picker.Parent.PointToScreen(Me.m_Picker.Location)
 			Dim workingArea As Rectangle = Screen.PrimaryScreen.WorkingArea
-			Me.m_DropDownHolder.Width = Me.m_Picker.DropDownWidth
+			If Me.m_Picker.DropDownWidth > 0 Then Me.m_DropDownHolder.Width = Me.m_Picker.DropDownWidth
 			If (p.X < workingArea.X) Then
 				p.X = workingArea.X
 			ElseIf (p.X + Me.m_DropDownHolder.Width > workingArea.Right) Then
