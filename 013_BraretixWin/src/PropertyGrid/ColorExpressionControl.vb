@@ -43,9 +43,10 @@ Public Class ColorExpressionControl
     m_ValueChanged = True
     If Me.ValueInvalid = False Then
       ' CInt prevents Byte overflow, since the four channels can sum to 1020. A non-empty all-zero
-      ' color warns once; ValueInvalid stops repeats, and the value is still stored.
+      ' color warns once; ValueInvalid stops repeats, and the value is still stored unless the
+      ' warning is cancelled.
       If newValue.IsEmpty = False And (CInt(newValue.A) + newValue.R + newValue.G + newValue.B) = 0 Then
-        MessageBox.Show(String.Format("Invalid '{1}' value.{0}The color '{2}' is not a known color.", vbNewLine, ExpressionProperty.Name, newValue.Name), [Shared].Runtime.ApplicationInformation.ApplicationName, MessageBoxButtons.OKCancel, MessageBoxIcon.Exclamation)
+        If MessageBox.Show(String.Format("Invalid '{1}' value.{0}The color '{2}' is not a known color.", vbNewLine, ExpressionProperty.Name, newValue.Name), [Shared].Runtime.ApplicationInformation.ApplicationName, MessageBoxButtons.OKCancel, MessageBoxIcon.Exclamation) = DialogResult.Cancel Then Exit Sub
         Me.Grid.Validate()
         Me.ValueInvalid = True
       End If
