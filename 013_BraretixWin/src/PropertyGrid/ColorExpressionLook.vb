@@ -37,11 +37,15 @@ Public Class ColorExpressionLook
         If Not IsNothing(Me.ExpressionProperty) Then
             ' A Nothing value converts to Color.Empty, whose alpha is 0, so only the border shows.
             Dim color As Color = CType(Me.ExpressionProperty.Value, Color)
-            e.Graphics.FillRectangle(New SolidBrush(color), e.PreviewRect)
-            e.Graphics.DrawRectangle(New Pen(Me.Grid.GridColor, 1.5F), e.PreviewRect)
+            Using previewBrush As New SolidBrush(color), borderPen As New Pen(Me.Grid.GridColor, 1.5F)
+                e.Graphics.FillRectangle(previewBrush, e.PreviewRect)
+                e.Graphics.DrawRectangle(borderPen, e.PreviewRect)
+            End Using
         Else
-            e.Graphics.FillRectangle(New SolidBrush(Color.White), e.PreviewRect)
-            e.Graphics.DrawRectangle(New Pen(Me.Grid.GridColor, 1.5F), e.PreviewRect)
+            Using previewBrush As New SolidBrush(Color.White), borderPen As New Pen(Me.Grid.GridColor, 1.5F)
+                e.Graphics.FillRectangle(previewBrush, e.PreviewRect)
+                e.Graphics.DrawRectangle(borderPen, e.PreviewRect)
+            End Using
         End If
 
     End Sub
