@@ -62,7 +62,7 @@ Public Class EventControl : Implements IInPlaceControl
 
         Dim initialExpression As String
         If (m_IsMultiLine) Then
-            initialExpression = m_MultiLineText.Replace(Microsoft.VisualBasic.vbLf, String.Empty)
+            initialExpression = m_MultiLineText.Replace(Microsoft.VisualBasic.vbCr, String.Empty)
         Else
             initialExpression = m_SingleLineText
         End If
