@@ -37,7 +37,7 @@ Public Class EventLook
     End Sub
 
     Public Overrides Sub OnDraw(ByVal graphics As System.Drawing.Graphics, ByVal valueRect As System.Drawing.Rectangle, ByVal textColor As System.Drawing.Color, ByVal propEnum As VisualHint.SmartPropertyGrid.PropertyEnumerator, ByVal drawAnotherString As String, ByVal multipleTexts As Boolean, ByVal drawValueIn As VisualHint.SmartPropertyGrid.PropertyValue.DrawValueIn)
-        Dim img As Bitmap = My.Resources.HasExpression
+        Dim img As Bitmap = Nothing
         Dim str As String = Me.DisplayString
         Dim sizeF As SizeF = graphics.MeasureString(str, Me.m_Grid.Font)
         Dim solidBrush As SolidBrush = New SolidBrush(Me.m_Grid.GridBackColor)
@@ -55,10 +55,13 @@ Public Class EventLook
             ' Error icon sits left of the mode icon. With Right 200 and 16-pixel icons it starts
             ' at 200 - 16 - 16 - 7 = 161. Its background is filled first to cover text beneath.
             img = My.Resources.ModeError
-            valueRect2 = New Rectangle(valueRect.Right - img.Width - My.Resources.HasExpression.Width - 7, valueRect.Top, img.Width + MarginWidth * 2, valueRect.Height)
+            Dim modeImg As Bitmap = My.Resources.HasExpression
+            valueRect2 = New Rectangle(valueRect.Right - img.Width - modeImg.Width - 7, valueRect.Top, img.Width + MarginWidth * 2, valueRect.Height)
+            modeImg.Dispose()
             graphics.FillRectangle(solidBrush, valueRect2)
             valueRect2 = New Rectangle(valueRect2.Left, CInt(CDbl(valueRect.Top) + CDbl(valueRect.Height - CDbl(img.Height)) * 0.5), img.Width, img.Height)
             graphics.DrawImage(img, valueRect2)
+            img.Dispose()
         End If
 
         'Select case between HasValue or HasExpression mode
@@ -75,6 +78,9 @@ Public Class EventLook
 
         valueRect2 = New Rectangle(valueRect2.Left, CInt(CDbl(valueRect.Top) + CDbl(valueRect.Height - CDbl(img.Height)) * 0.5), img.Width, img.Height)
         graphics.DrawImage(img, valueRect2)
+        img.Dispose()
+        solidBrush.Dispose()
+        solidBrush2.Dispose()
     End Sub
 
     Public Overrides Sub AttachProperty(ByVal propEnum As VisualHint.SmartPropertyGrid.PropertyEnumerator)
