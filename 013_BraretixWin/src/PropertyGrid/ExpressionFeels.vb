@@ -50,6 +50,8 @@ Public Class BooleanExpressionFeel
         ' The base constructor has already created and added a plain BaseExpressionControl.
         ' Control is then pointed at the list, which is added as well.
         MyBase.New(grid)
+        grid.InternalGrid.Controls.Remove(Me.Control)
+        Me.Control.Dispose()
         Dim li As New ListExpressionControl(Of Boolean)(grid)
         ' Insertion order fixes the list index: True is 0 and False is 1.
         li.AddItem(New ExpressionListItem(Of Boolean)("True", True))
@@ -66,6 +68,8 @@ Public Class ColorExpressionFeel
 
     Public Sub New(ByVal grid As VisualHint.SmartPropertyGrid.PropertyGrid)
         MyBase.New(grid)
+        grid.InternalGrid.Controls.Remove(Me.Control)
+        Me.Control.Dispose()
         Me.Control = New ColorExpressionControl(grid)
         grid.InternalGrid.Controls.Add(Me.Control)
     End Sub
