@@ -55,7 +55,10 @@ Public Class ListExpressionControl(Of T)
         ' text must be non-empty, because First() is taken on each.
         If Not e.Handled Then
             'assert that we start witht he character
-            Dim c As Char = Char.ToLower(Chr(e.KeyCode))
+            Dim code As Keys = e.KeyCode
+            If code >= Keys.NumPad0 AndAlso code <= Keys.NumPad9 Then code = CType(code - Keys.NumPad0 + Keys.D0, Keys)
+            If Not ((code >= Keys.A AndAlso code <= Keys.Z) OrElse (code >= Keys.D0 AndAlso code <= Keys.D9)) Then Return
+            Dim c As Char = Char.ToLower(Chr(code))
 
             'find the character
             Dim found As IEnumerable(Of String) = (From s In Me.DropDownList1.AutoCompleteCustomSource.Cast(Of Object)() Select str = CType(s, String) Where Char.ToLower(str.First()) = c)
