@@ -266,7 +266,11 @@ Public Class HistoryMessageLogger
 
     For Each lvwItem As ListViewItem In lvwMessages.Items
       For Each lvwSubItem As ListViewItem.ListViewSubItem In lvwItem.SubItems
-        textToSave.Append(lvwSubItem.Text)
+        If separator = "," AndAlso lvwSubItem.Text.IndexOfAny(New Char() {","c, """"c, ControlChars.Cr, ControlChars.Lf}) >= 0 Then
+          textToSave.Append("""" & lvwSubItem.Text.Replace("""", """""") & """")
+        Else
+          textToSave.Append(lvwSubItem.Text)
+        End If
         ' The separator goes between sub-items, never after the last one.
         If lvwSubItem IsNot lvwItem.SubItems(lvwItem.SubItems.Count - 1) Then textToSave.Append(separator)
       Next
