@@ -331,8 +331,8 @@ Namespace Runtime
                 ' example 100 + 1 = 101 lines. Assigning Lines rewrites the box as plain text, so
                 ' the colouring of the kept lines is not carried over.
                 If MaxLines > 0 Then
-                    If .Lines.Length >= (MaxLines + MaxLineTolerance) Then
-                        .Lines = ArrayTools.GetRange(Of String)(.Lines, MaxLineTolerance * 2)
+                    If .Lines.Length >= (MaxLines + MaxLineTolerance) AndAlso .Lines.Length > MaxLines Then
+                        .Lines = ArrayTools.GetRange(Of String)(.Lines, .Lines.Length - MaxLines)
                     End If
                 End If
 
