@@ -8,9 +8,8 @@ Public Class SelectDateTimeRange
         Dim result As Single
         ' Text that is not numeric returns NaN, so callers must test the result with Single.IsNaN.
         If IsNumeric(TextBoxLength.Text) = False Then Return Single.NaN
-        ' CLng rounds fractional input to a whole number before scaling, so 1.6 Hours becomes 2
-        ' hours (7200).
-        result = CLng(TextBoxLength.Text)
+        ' CSng keeps fractional input before scaling, so 1.6 Hours becomes 5760 seconds.
+        result = CSng(TextBoxLength.Text)
 
         Select Case ComboBoxUnits.Text
             Case "Seconds"
