@@ -15,6 +15,9 @@ Public NotInheritable Class Manager
     <DllImport("Gdi32.dll")> Private Shared Function CreateDC(ByVal lpszDriver As String, ByVal lpszDeviceName As String, ByVal lpszOutput As String, ByVal devMode As IntPtr) As IntPtr
     End Function
 
+    <DllImport("Gdi32.dll")> Private Shared Function DeleteDC(ByVal hDC As IntPtr) As Boolean
+    End Function
+
     Private Const LOGPIXELSX As Integer = &H58
     Private Const LOGPIXELSY As Integer = &H5A
 
@@ -29,7 +32,12 @@ Public NotInheritable Class Manager
     End Function
 
     Private Shared Function DPI(ByVal logPixelOrientation As Integer) As Integer
-        Return GetDeviceCaps(CreateDC("DISPLAY", Nothing, Nothing, IntPtr.Zero), logPixelOrientation)
+        Dim hDC As IntPtr = CreateDC("DISPLAY", Nothing, Nothing, IntPtr.Zero)
+        Try
+            Return GetDeviceCaps(hDC, logPixelOrientation)
+        Finally
+            DeleteDC(hDC)
+        End Try
     End Function
 
     ''' <summary>Sets the standard number of pixels per point based on the screen resolution.</summary>
