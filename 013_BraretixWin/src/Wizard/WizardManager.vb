@@ -468,6 +468,7 @@ Namespace Wizard
             Me.m_TitleBarPanel.Dispose()
             Me.m_PagesPanel.Dispose()
             Me.m_ButtonsBar.Dispose()
+            Me.m_MapPanel.Dispose()
 
         End Sub
 
@@ -521,9 +522,35 @@ Namespace Wizard
         End Sub
 
         Public Sub RemovePage(ByVal page As IWizardPage)
+            Dim Index As Integer = Me.m_Pages.IndexOf(page)
             page.Wizard = Nothing
             Me.m_Pages.Remove(page)
             Me.m_PagesPanel.Controls.Remove(page.ControlToDisplay)
+
+            If Index = -1 Then
+                Return
+            End If
+
+            ' Drops the page's map label and moves the following labels up one row.
+            Me.m_MapLabels(Index).Dispose()
+            Me.m_MapLabels.RemoveAt(Index)
+            For I As Integer = Index To Me.m_MapLabels.Count - 1
+                Me.m_MapLayout.SetRow(Me.m_MapLabels(I), I)
+            Next
+            Me.m_MapLayout.RowStyles.RemoveAt(Me.m_MapLayout.RowStyles.Count - 1)
+            Me.m_MapLayout.RowCount = Math.Max(Me.m_Pages.Count, 1)
+            Me.m_MapLayout.Height = Me.m_Pages.Count * 40
+
+            If Index < Me.m_ActivePageIndex Then
+                Me.m_ActivePageIndex -= 1
+                Me.m_MapLayout.SetRow(Me.m_MapCurrentPageImage, Me.m_ActivePageIndex)
+            ElseIf Index = Me.m_ActivePageIndex Then
+                Me.m_ActivePageIndex = -1
+                Me.m_MapLayout.SetRow(Me.m_MapCurrentPageImage, 0)
+                Me.GotoPage(Math.Min(Index, Me.m_Pages.Count - 1))
+            End If
+
+            Me.AjustButtons()
         End Sub
 
 #End Region
@@ -576,6 +603,15 @@ Namespace Wizard
                 Direction = PageChangeDirection.Backward
             Else
                 Direction = PageChangeDirection.Forward
+            End If
+
+            ' A hidden target with no showable page beyond it leaves the current page in place.
+            Dim CurrentIndex As Integer = Me.m_ActivePageIndex
+            Me.m_ActivePageIndex = pageIndex
+            Dim CanReach As Boolean = Me.m_Pages(pageIndex).CanBeShown OrElse Me.IsOnePageShowable(Direction)
+            Me.m_ActivePageIndex = CurrentIndex
+            If Not CanReach Then
+                Return
             End If
 
             Dim PreviousPage As IWizardPage = Nothing
