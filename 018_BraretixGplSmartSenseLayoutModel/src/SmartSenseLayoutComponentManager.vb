@@ -81,6 +81,7 @@ Public Class SmartSenseLayoutComponentManager
         ' Throws SmartSenseLayoutDuplicateIdException when the id is already recorded in
         ' m_UsedIdentifiers.
         ValidateUniqueId(id, True)
+        m_UsedIdentifiers.Add(id)
 
         Return InternalCreateComponent(Of T)(id)
     End Function
