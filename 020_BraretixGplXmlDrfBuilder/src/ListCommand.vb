@@ -99,7 +99,8 @@ Public Class ListCommand
         ' First print the applied command line
         ' 
         Console.WriteLine("")
-        Console.WriteLine("Command:{0}", Environment.CommandLine.Substring(Environment.CommandLine.IndexOf(".exe") + 5))
+        Dim commandArgs As String() = Environment.GetCommandLineArgs()
+        Console.WriteLine("Command:{0}", String.Join(" ", commandArgs, 1, commandArgs.Length - 1))
         ' Source mode is chosen whenever any source folder is set. Otherwise the destination
         ' folder is listed.
         If Not m_SourceFolders.Count = 0 Then
