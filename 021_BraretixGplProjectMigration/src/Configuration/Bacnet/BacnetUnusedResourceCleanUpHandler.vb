@@ -44,13 +44,14 @@ Namespace Configuration.Bacnet
             CleanUpMethods.Add(GetType(InternalVariableResource), AddressOf OnCleanUpInternalVariableResource)
         End Sub
         ''' <summary>
-        ''' Deletes hidden object-value and PID resources that have no users. While the handler is
-        ''' attached, delete tasks raised for these resources are cancelled.
+        ''' Deletes hidden object-value resources that have no users and keep their default
+        ''' settings, and hidden PID resources that have no users. While the handler is attached,
+        ''' delete tasks raised for these resources are cancelled.
         ''' </summary>
         Private Sub OnCleanUpObjectResource(ByVal value As System.Type)
             AddHandler Me.Project.TaskManager.TaskAdding, AddressOf OnTaskManagerAddingTask
             For Each resource As BacnetObjectValueResource In Me.Project.ResourceManager.GetResources(GetType(BacnetObjectValueResource), True)
-                If Not HasResourceUsers(resource) AndAlso IsForceNonVisibility(resource) Then
+                If Not HasResourceUsers(resource) AndAlso IsForceNonVisibility(resource) AndAlso Not AreBacnetObjectValuesChanged(resource) Then
 
                     m_RemovedResourceCount += 1
                     ' The key is the type name joined with the index, for example a
