@@ -48,8 +48,9 @@ Namespace Global.Braretix.Gpl.Configuration.IP2.ChangeDetection
             ValidateCanAnalyze(resource, projectConfig, deviceConfig)
             Dim storePath As String = Nothing
             ' The store path is looked up under the key "Read" followed by the project
-            ' configuration's context. The returned success flag is not checked.
-            resource.TryGetComponentRequestAbsoluteUri("Read" + projectConfig.Context, storePath)
+            ' configuration's context, or the device configuration's when the project has none.
+            ' The returned success flag is not checked.
+            resource.TryGetComponentRequestAbsoluteUri("Read" + If(projectConfig, deviceConfig).Context, storePath)
 
             Dim details As ChangeInfo = Nothing
             ' The ?. operator passes Nothing for a missing side. The brief result keeps only the
@@ -62,7 +63,7 @@ Namespace Global.Braretix.Gpl.Configuration.IP2.ChangeDetection
         Public Function PerformDetailedAnalysis(resource As IIP2Resource, projectConfig As IResourceConfigurationData, deviceConfig As IResourceConfigurationData) As IP2ResourceConfigurationDetailedAnalysis Implements IIP2ResourceConfigurationAnalyzer.PerformDetailedAnalysis
             ValidateCanAnalyze(resource, projectConfig, deviceConfig)
             Dim storePath As String = Nothing
-            resource.TryGetComponentRequestAbsoluteUri("Read" + projectConfig.Context, storePath)
+            resource.TryGetComponentRequestAbsoluteUri("Read" + If(projectConfig, deviceConfig).Context, storePath)
 
             Dim details As ChangeInfo = Nothing
             Dim hasChanges = CheckForChanges(storePath, DirectCast(projectConfig, BinaryResourceConfigurationData)?.BinaryData, DirectCast(deviceConfig, BinaryResourceConfigurationData)?.BinaryData, details)
