@@ -247,7 +247,7 @@ Namespace Configuration.IP2.SmartSense.Default
 		Private m_CompilationLock As Object = New Object()
 
 		<NonSerialized>
-		Private m_OldConfigurationRevision As UInteger
+		Private m_OldConfigurationRevision As UInteger?
 		<NonSerialized>
 		Private m_OldCompilationDataCrc As UInteger?
 
