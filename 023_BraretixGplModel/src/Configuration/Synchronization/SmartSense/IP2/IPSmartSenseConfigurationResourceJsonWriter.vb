@@ -40,7 +40,7 @@ Public Class IPSmartSenseConfigurationResourceJsonWriter
         ' Properties are matched by reference, so each branch handles one property instance of the
         ' current resource, and everything else goes to the base writer. DefaultLanguage holds a
         ' display name and is written as the Name of the first language with an equal DisplayName,
-        ' so it must match an entry in Languages.
+        ' or as an empty string when no entry in Languages matches.
         If prop Is Me.ObjectToWrite.Languages Then
             '' Languages
             Dim json As JProperty
@@ -58,11 +58,11 @@ Public Class IPSmartSenseConfigurationResourceJsonWriter
 
         ElseIf prop Is Me.ObjectToWrite.DefaultLanguage Then
             '' Misc
-            '' Only the name is serialized
+            '' Only the name is serialized, an empty one when no language matches
             JsonTools.AppendProperty(node, Me.AttributeResolver.GetJsonPropertyName(prop)).Value =
-                Me.ObjectToWrite.Languages.Value.FirstOrDefault(
+                If(Me.ObjectToWrite.Languages.Value.FirstOrDefault(
                     Function(l) l.DisplayName.Value.Equals(Me.ObjectToWrite.DefaultLanguage.Value)
-                ).Name.Value
+                )?.Name.Value, String.Empty)
 
         ElseIf prop Is Me.ObjectToWrite.ShowTemperatureInternalSensorOnRemoteControl OrElse
                prop Is Me.ObjectToWrite.ShowHumidityInternalSensorOnRemoteControl Then
