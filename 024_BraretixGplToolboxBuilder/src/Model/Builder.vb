@@ -304,6 +304,7 @@ Namespace Model
             myProcess.WaitForExit()
             Application.DoEvents()
             RemoveHandler myProcess.OutputDataReceived, AddressOf OnBuildOutputReceived
+            myProcess.Dispose()
         End Sub
 
         Friend Sub OnBuildOutputReceived(ByVal sender As Object, ByVal e As System.Diagnostics.DataReceivedEventArgs)
