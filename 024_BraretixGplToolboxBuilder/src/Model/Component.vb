@@ -534,7 +534,7 @@ Namespace Model
             ' {Toolbox.Filename} / {Toolbox.Name}
             stringToExpand = Regex.Replace(stringToExpand, "\{\s*Toolbox.(File)?name\s*\}", Me.ProgramaticName, RegexOptions.IgnoreCase)
             ' {Toolbox.Version}
-            stringToExpand = Regex.Replace(stringToExpand, "\{\s*Toolbox.Version\s*\}", Me.Version.ToString, RegexOptions.IgnoreCase)
+            stringToExpand = Regex.Replace(stringToExpand, "\{\s*Toolbox.Version\s*\}", Me.Version & String.Empty, RegexOptions.IgnoreCase)
             ' {Toolbox.Company}
             stringToExpand = Regex.Replace(stringToExpand, "\{\s*Toolbox.Company\s*\}", Me.Company, RegexOptions.IgnoreCase)
             ' {Toolbox.Description}
@@ -595,7 +595,7 @@ Namespace Model
                     End Using
                 End Using
             Catch ex As Exception
-                Return False
+                Return True
             End Try
 
             Return originalContent <> newContent
