@@ -246,7 +246,9 @@ Namespace Model
             Dim bTempData As Byte() = DirectCast(info.GetValue("Icon", GetType(Byte())), Byte())
 
             Using imageStream As New MemoryStream(bTempData)
-                Me.m_Icon = Bitmap.FromStream(imageStream)
+                Using streamImage As Image = Bitmap.FromStream(imageStream)
+                    Me.m_Icon = New Bitmap(streamImage)
+                End Using
             End Using
 
             Me.m_File = info.GetString("SourceFile")
