@@ -199,6 +199,7 @@ Namespace Global.Braretix.Gpl.Skin
             ' returns without changing anything and without logging.
             If isOk Then
 
+                Me.m_Main = Me.m_Application.MainForm
                 Me.ExecuteActions()
 
             End If
@@ -603,15 +604,15 @@ Namespace Global.Braretix.Gpl.Skin
         ''' </summary>
         ''' <remarks>Used for an undo action (Restore).</remarks>
         Private Sub RestoreImages(pane As DockablePaneBase, backupImages As Dictionary(Of String, Bitmap))
-            ' Only panes whose caption is a key in backupImages change. The current skin image is
-            ' disposed first, then the backup clone is assigned, and a failed assignment is
-            ' ignored.
+            ' Only panes whose caption is a key in backupImages change. The current image is
+            ' disposed first unless it is a cached main image shared with tools, then the backup
+            ' clone is assigned, and a failed assignment is ignored.
             Select Case True
                 Case TypeOf pane Is DockableControlPane
                     If backupImages.ContainsKey(pane.Text) Then
                         Dim _PrevImage As Bitmap = backupImages(pane.Text)
                         Dim _CurrrentImage As Bitmap = CType(pane.Settings.TabAppearance.Image, Bitmap)
-                        If Not _CurrrentImage Is Nothing Then
+                        If Not _CurrrentImage Is Nothing AndAlso Not Me.m_MainImages.ContainsValue(_CurrrentImage) Then
                             Try
                                 _CurrrentImage.Dispose()
                             Catch ex As Exception
@@ -888,16 +889,16 @@ Namespace Global.Braretix.Gpl.Skin
         Private Sub SeDocumentViewImages()
             ' Calibri 12 pt; the last argument is GDI character set 0.
             Braretix.Shared.Runtime.CustomizablePropertyManager.AddPropertyValue(GetType(Braretix.Gpl.UI.Documents.Views.DrawingForm), "EditorFont", New Font("Calibri", 12.0!, FontStyle.Regular, GraphicsUnit.Point, CType(0, Byte)))
-            Braretix.Shared.Runtime.CustomizablePropertyManager.AddPropertyValue(GetType(Braretix.Gpl.UI.Documents.Views.DrawingForm), "Icon", System.Drawing.Icon.FromHandle(Me.GetMainImage("DrawingDocumentSmall").GetHicon))
+            Braretix.Shared.Runtime.CustomizablePropertyManager.AddPropertyValue(GetType(Braretix.Gpl.UI.Documents.Views.DrawingForm), "Icon", Braretix.Shared.Tools.ImageTools.CreateIconFromImage(Me.GetMainImage("DrawingDocumentSmall"), New Size(16, 16)))
             Braretix.Shared.Runtime.CustomizablePropertyManager.AddPropertyValue(GetType(Braretix.Gpl.UI.Documents.Views.DrawingForm), "Image", Me.GetMainImage("DrawingDocumentSmall"))
 
-            Braretix.Shared.Runtime.CustomizablePropertyManager.AddPropertyValue(GetType(Braretix.Gpl.UI.Documents.Views.TextDocumentView), "Icon", System.Drawing.Icon.FromHandle(Me.GetMainImage("TextDocumentSmall").GetHicon))
+            Braretix.Shared.Runtime.CustomizablePropertyManager.AddPropertyValue(GetType(Braretix.Gpl.UI.Documents.Views.TextDocumentView), "Icon", Braretix.Shared.Tools.ImageTools.CreateIconFromImage(Me.GetMainImage("TextDocumentSmall"), New Size(16, 16)))
             Braretix.Shared.Runtime.CustomizablePropertyManager.AddPropertyValue(GetType(Braretix.Gpl.UI.Documents.Views.TextDocumentView), "Image", Me.GetMainImage("TextDocumentSmall"))
             Braretix.Shared.Runtime.CustomizablePropertyManager.AddPropertyValue(GetType(Braretix.Gpl.UI.Documents.Views.TextDocumentView), "BackColor", Me.MainFormBackColor)
 
             ' This entry is keyed by a full type name string on IDocumentView rather than by the
             ' view's own type.
-            Braretix.Shared.Runtime.CustomizablePropertyManager.AddPropertyValue(GetType(Braretix.Gpl.UI.Documents.Views.IDocumentView), "Braretix.Gpl.Layout.Default.Views.DefaultLayoutDocumentViewIcon", System.Drawing.Icon.FromHandle(Me.GetApplicationImage("LayoutDocument").GetHicon))
+            Braretix.Shared.Runtime.CustomizablePropertyManager.AddPropertyValue(GetType(Braretix.Gpl.UI.Documents.Views.IDocumentView), "Braretix.Gpl.Layout.Default.Views.DefaultLayoutDocumentViewIcon", Braretix.Shared.Tools.ImageTools.CreateIconFromImage(Me.GetApplicationImage("LayoutDocument"), New Size(16, 16)))
 
         End Sub
         Private Sub SetApplicationRunTimeImages()
@@ -1294,7 +1295,7 @@ Namespace Global.Braretix.Gpl.Skin
             ' Information.
             Braretix.Shared.Runtime.CustomizablePropertyManager.AddPropertyValue(GetType(Braretix.Gpl.UI.UIPlatforms.Synchronization.DeviceResultDisplay), "Information", Me.GetApplicationImage("Information"))
             Braretix.Shared.Runtime.CustomizablePropertyManager.AddPropertyValue(GetType(Braretix.Gpl.UI.UIPlatforms.Synchronization.DeviceResultDisplay), "Warning", Me.GetApplicationImage("Warning"))
-            Braretix.Shared.Runtime.CustomizablePropertyManager.AddPropertyValue(GetType(Braretix.Gpl.UI.UIPlatforms.Synchronization.DeviceResultDisplay), "CriticalError", Me.GetApplicationImage("Warning"))
+            Braretix.Shared.Runtime.CustomizablePropertyManager.AddPropertyValue(GetType(Braretix.Gpl.UI.UIPlatforms.Synchronization.DeviceResultDisplay), "CriticalError", Me.GetApplicationImage("CriticalError"))
 
             Braretix.Shared.Runtime.CustomizablePropertyManager.AddPropertyValue(GetType(Braretix.Gpl.UI.UIPlatforms.NeuronChip.NetworkVariableInputConfiguration), "Warning", Me.GetApplicationImage("Warning"))
             Braretix.Shared.Runtime.CustomizablePropertyManager.AddPropertyValue(GetType(Braretix.Gpl.UI.UIPlatforms.NeuronChip.NetworkVariableInputConfiguration), "Warning", Me.GetApplicationImage("Warning"))
@@ -1663,8 +1664,8 @@ Namespace Global.Braretix.Gpl.Skin
 
 #Region "Main Form Events"
         ''' <summary>
-        ''' Runs only while m_Main holds the main form, from construction until Unregister clears
-        ''' it. Maximised gives a 32-pixel status bar; any other state gives 23.
+        ''' Runs only while m_Main holds the main form, from construction or Register until
+        ''' Unregister clears it. Maximised gives a 32-pixel status bar; any other state gives 23.
         ''' </summary>
         Private Sub m_Main_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles m_Main.Resize
             If Me.Application.MainForm.WindowState = FormWindowState.Maximized Then
