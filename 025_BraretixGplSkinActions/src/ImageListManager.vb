@@ -61,9 +61,9 @@ Public Class ImageListManager
                 '   Verify if we have keys 
                 If keys.Count > NumericConstants.INT_0 Then
 
-                    ' Keys are reapplied by position, so keys needs at least images.Length
-                    ' entries. For example, 3 new images need 3 old keys.
-                    Dim Index As Integer = images.Length - 1
+                    ' Keys are reapplied by position, as far as there are old keys. For
+                    ' example, 3 new images with 2 old keys leave the third image unnamed.
+                    Dim Index As Integer = Math.Min(images.Length, keys.Count) - 1
 
                     For i As Integer = NumericConstants.INT_0 To Index Step NumericConstants.INT_1
                         list.Images.SetKeyName(i, keys(i))
