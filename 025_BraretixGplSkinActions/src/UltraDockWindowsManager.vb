@@ -326,7 +326,7 @@ Public Class UltraDockWindowsManager
                 Dim igCtx As IGContextMenu = TryCast(ctxMenu, IGContextMenu)
                 ' The Contains check stops one menu from getting a second Popup handler on
                 ' repeated right clicks.
-                If Not Me.m_ListMenu.Contains(igCtx) Then
+                If igCtx IsNot Nothing AndAlso Not Me.m_ListMenu.Contains(igCtx) Then
                     Me.m_ListMenu.Add(igCtx)
                     AddHandler igCtx.Popup, AddressOf OnPopup
                 End If
