@@ -74,7 +74,9 @@ Public Class UltraExplorerBarAppearancesManager
                 Appearance.Execute(expbar.ItemSettings.AppearancesSmall.Appearance)
                 HotTrackAppearance.Execute(expbar.ItemSettings.AppearancesSmall.HotTrackAppearance)
 
-                ' Each Execute adds these handlers again, and they are not removed here.
+                ' Each Execute detaches these handlers first, so they are attached only once.
+                RemoveHandler expbar.GroupExpanded, AddressOf ultraExplorerBar1_NavigationPaneExpanding
+                RemoveHandler expbar.GroupCollapsed, AddressOf ultraExplorerBar1_NavigationPaneCollapsing
                 AddHandler expbar.GroupExpanded, AddressOf ultraExplorerBar1_NavigationPaneExpanding
                 AddHandler expbar.GroupCollapsed, AddressOf ultraExplorerBar1_NavigationPaneCollapsing
 
