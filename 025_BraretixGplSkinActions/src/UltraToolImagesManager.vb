@@ -35,18 +35,13 @@ Public Class UltraToolImagesManager : Inherits Action
         Dim type As Type = Me.GetBaseKeyType(form)
         If type Is Nothing Then Return
         Dim imagesToClear As New List(Of System.Drawing.Bitmap)
-        Dim executed As Boolean = True
         For Each tool As ToolBase In toolManager.Tools
             If CustomizablePropertyManager.Exists(type, tool.Key) Then
                 Dim actualImage As Image = DirectCast(tool.SharedProps.AppearancesSmall.Appearance.Image, Image)
                 Dim newImage As Image = DirectCast(CustomizablePropertyManager.GetPropertyValue(type, tool.Key), Image)
-                ' The current image is already the customized one, so an earlier run applied
-                ' it. Processing stops, later tools are left as they are, and nothing
-                ' collected so far is disposed.
-                If newImage Is actualImage Then
-                    executed = False
-                    Exit For
-                Else
+                ' A current image that is already the customized one (an earlier run applied it)
+                ' is not queued, and processing goes on with the next tools.
+                If newImage IsNot actualImage Then
                     ' An old image is queued only when it is replaced by a real image. A
                     ' customized Nothing clears the image without disposing the old one.
                     If actualImage IsNot Nothing AndAlso newImage IsNot Nothing Then
@@ -57,16 +52,17 @@ Public Class UltraToolImagesManager : Inherits Action
             End If
 
             If CustomizablePropertyManager.Exists(type, tool.Key & "Large") Then
-                If tool.SharedProps.AppearancesLarge.Appearance.Image IsNot Nothing Then
+                Dim newLargeImage As Object = CustomizablePropertyManager.GetPropertyValue(type, tool.Key & "Large")
+                If tool.SharedProps.AppearancesLarge.Appearance.Image IsNot Nothing AndAlso tool.SharedProps.AppearancesLarge.Appearance.Image IsNot newLargeImage Then
                     ' Replaced images must be Bitmaps, or the cast throws.
                     imagesToClear.Add(DirectCast(tool.SharedProps.AppearancesLarge.Appearance.Image, System.Drawing.Bitmap))
                 End If
-                tool.SharedProps.AppearancesLarge.Appearance.Image = CustomizablePropertyManager.GetPropertyValue(type, tool.Key & "Large")
+                tool.SharedProps.AppearancesLarge.Appearance.Image = newLargeImage
             End If
         Next
         ' Disposal waits until every tool has its new image, so no tool still points at a
         ' disposed one.
-        If executed Then CustomizablePropertyManager.DisposeImages(imagesToClear.ToArray)
+        CustomizablePropertyManager.DisposeImages(imagesToClear.ToArray)
         imagesToClear.Clear()
     End Sub
 
