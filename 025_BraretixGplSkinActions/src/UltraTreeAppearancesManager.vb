@@ -141,7 +141,7 @@ Public Class UltraTreeAppearancesManager
 
   Private Sub ChangeNodeImage(ByVal node As Infragistics.Win.UltraWinTree.UltraTreeNode, ByVal image As Bitmap)
 
-    Dim previousImage As Bitmap = CType(If(node.LeftImages.Count > 0, node.LeftImages(0), If(node.Override.NodeAppearance.Image IsNot Nothing, node.Override.NodeAppearance.Image, Nothing)), Bitmap)
+    Dim previousImage As Bitmap = TryCast(If(node.LeftImages.Count > 0, node.LeftImages(0), If(node.Override.NodeAppearance.Image IsNot Nothing, node.Override.NodeAppearance.Image, Nothing)), Bitmap)
 
     node.LeftImages.Clear()
     node.Override.NodeAppearance.Image = image
@@ -227,7 +227,7 @@ Public Class UltraTreeAppearancesManager
         End If
         node.LeftImages.Clear()
         If previousImage Is Nothing AndAlso node.Override.NodeAppearance.Image IsNot Nothing Then
-          previousImage = CType(node.Override.NodeAppearance.Image, Bitmap)
+          previousImage = TryCast(node.Override.NodeAppearance.Image, Bitmap)
         End If
         node.Override.NodeAppearance.Image = Nothing
 
