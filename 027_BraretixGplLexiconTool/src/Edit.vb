@@ -60,8 +60,10 @@ Public Class Edit
             Dialog.CheckFileExists = True
             Dim Extension As String = Me.InputPath
             ' The filter reuses the current file's extension, e.g. "C:\p\a.gfx" gives "gfx" and
-            ' the filter "*.gfx".
-            Extension = Extension.Substring(Extension.LastIndexOf(".") + 1)
+            ' the filter "*.gfx". A name without an extension gives the filter "*.*".
+            Extension = Extension.Substring(Extension.LastIndexOfAny(New Char() {"\"c, "/"c}) + 1)
+            Extension = If(Extension.Contains("."), Extension.Substring(Extension.LastIndexOf(".") + 1), "")
+            If Extension.Length = 0 Then Extension = "*"
             Dialog.Filter = String.Format("Project Files (*.{0})|*.{0}", Extension)
             ' InitialDirectory is set only for an existing file, so a typed path for a missing
             ' file is ignored.
@@ -80,7 +82,10 @@ Public Class Edit
             Dialog.OverwritePrompt = True
             Dialog.CreatePrompt = False
             Dim Extension As String = Me.OutputPath
-            Extension = Extension.Substring(Extension.LastIndexOf(".") + 1)
+            ' As for the input, a name without an extension gives the filter "*.*".
+            Extension = Extension.Substring(Extension.LastIndexOfAny(New Char() {"\"c, "/"c}) + 1)
+            Extension = If(Extension.Contains("."), Extension.Substring(Extension.LastIndexOf(".") + 1), "")
+            If Extension.Length = 0 Then Extension = "*"
             Dialog.Filter = String.Format("Project Files (*.{0})|*.{0}", Extension)
             Dialog.FileName = Me.OutputPath
             If (Not String.IsNullOrEmpty(Me.OutputPath) AndAlso System.IO.File.Exists(Me.OutputPath)) Then
