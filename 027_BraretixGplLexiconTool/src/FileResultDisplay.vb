@@ -149,7 +149,7 @@ Public Class FileResultDisplay
 
         ' Calls from other threads are re-posted to the form's UI thread.
         If Me.InvokeRequired Then
-            Me.FindForm().BeginInvoke(New LexiconNotifier(Sub() RichTextWriteLine(color, dateValue, displayMessage, bold)))
+            Me.FindForm().BeginInvoke(New LexiconNotifier(Sub() RichTextWriteLine(color, dateValue, displayvalue, bold)))
         Else
 
             ' A message that is only a line break becomes a blank line with no timestamp.
