@@ -121,20 +121,20 @@ Public Class SelectLexiconFilesPage
                 End If
                 Return False
             End Try
+            ComboBoxExcelColumns.Items.Clear()
             FillLexiconColumns(excelcols)
             If excelcols Is Nothing Then Return False
             Select Case excelcols.Count
                 Case 0
                     MessageBox.Show(Me, TextBoxLexiconExcelFile.Text & " may not be a valid lexicon Excel file, can you validate this?", "Validation", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                 Case 1
-                    Return True
                 Case Else
                     ' The automatic first-column selection is cleared so that the user has to pick
                     ' a column explicitly.
                     ComboBoxExcelColumns.SelectedItem = Nothing
                     MessageBox.Show(Me, "Can you select an item in the Lexicon groups (columns) list, please?", "Selection", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             End Select
-            Return False
+            If excelcols.Count <> 1 Then Return False
         End If
         ' A missing output folder is created here. If creation throws, the page change is blocked.
         If Not Directory.Exists(TextBoxOutputFileDirectory.Text) Then
@@ -349,6 +349,7 @@ Public Class SelectLexiconFilesPage
                     Dim lvi2 As New ListViewItem(New String() {lvi.SubItems(0).Text, info2.DisplayName, info2.Extension, info2.Path, info2.OutputFileDisplayName})
                     lvi2.Tag = info2
                     info2.Tag = lvi2
+                    info2.OutputFileOverrides = dialog.OutputFileCanbeOverrided
                     ListViewProjectFiles.Items.Insert(ListViewProjectFiles.Items.IndexOf(lvi), lvi2)
                     ListViewProjectFiles.Items.Remove(lvi)
                     Wizard.GetData(Of WizardData)().ProjectFileInfos.Remove(info.Name)
