@@ -327,6 +327,7 @@ Public Class SelectProjectFilesPage
             If (result = DialogResult.OK) Then
                 ' The Tag is set before the Text because the dialog's OverwritePrompt has already
                 ' asked about replacing the file. Later checks then treat this name as confirmed.
+                TextBoxOutputFileDirectory.Text = Path.GetDirectoryName(dlg.FileName)
                 TextBoxExcelFile.Tag = Path.GetFileName(dlg.FileName)
                 TextBoxExcelFile.Text = CStr(TextBoxExcelFile.Tag)
                 EnableButtons()
@@ -337,10 +338,10 @@ Public Class SelectProjectFilesPage
 
     Private Sub TextBoxOutputFileDirectory_TextChanged(sender As Object, e As EventArgs) Handles TextBoxOutputFileDirectory.TextChanged
         Me.Wizard.GetData(Of WizardData)().SetOutputFolder(Me.TextBoxOutputFileDirectory.Text)
+        ' The overwrite confirmation is dropped because the target folder may have changed.
+        Me.TextBoxExcelFile.Tag = String.Empty
         If String.IsNullOrEmpty(Me.TextBoxOutputFileDirectory.Text) Then
             Me.TextBoxOutputFileDirectory.Text = Me.Wizard.GetData(Of WizardData)().GetOutputFolder()
-            ' The overwrite confirmation is dropped because the target folder may have changed.
-            Me.TextBoxExcelFile.Tag = String.Empty
         End If
         UpdateLexiconFile()
     End Sub
