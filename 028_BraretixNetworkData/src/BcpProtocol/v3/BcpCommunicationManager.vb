@@ -170,6 +170,8 @@ Public MustInherit Class BcpCommunicationManager
         Catch ex As SocketException
 
             ErrorManager.LogErrorBackgroundOnly(ex)
+            Me.m_Client.Close()
+            Me.m_Client = Nothing
 
             'Rethrow
             Throw
@@ -265,6 +267,8 @@ Public MustInherit Class BcpCommunicationManager
         Catch ex As SocketException
 
             ErrorManager.LogErrorBackgroundOnly(ex)
+            Me.m_Client.Close()
+            Me.m_Client = Nothing
 
             'Rethrow
             Throw
@@ -664,7 +668,7 @@ Public MustInherit Class BcpCommunicationManager
         End If
 
         If Me.m_Stream IsNot Nothing Then
-            Me.m_Stream.Close(Me.m_DefaultTimeOut)
+            Me.m_Stream.Close(Me.m_DefaultTimeOut * 1000)
             Me.m_Stream.Dispose()
             Me.m_Stream = Nothing
         End If
