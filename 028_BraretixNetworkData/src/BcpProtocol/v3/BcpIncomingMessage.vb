@@ -42,11 +42,15 @@ Namespace BcpProtocol.v3
             Dim dataLength As Integer
 
             'First, read the header which is 24 bytes
-            bytesRead = Stream.Read(headerBuffer, 0, HeaderSize)
-            ' A zero-byte read means the server has closed the stream.
-            If bytesRead = 0 Then
-                Throw New BcpConnectionLostException
-            End If
+            Dim headerReadBytes = 0
+            While headerReadBytes < HeaderSize
+                bytesRead = Stream.Read(headerBuffer, headerReadBytes, HeaderSize - headerReadBytes)
+                ' A zero-byte read means the server has closed the stream.
+                If bytesRead = 0 Then
+                    Throw New BcpConnectionLostException
+                End If
+                headerReadBytes += bytesRead
+            End While
 
             'Read the header which allows to know the length of the data load
             Data.ReadHeader(headerBuffer)
