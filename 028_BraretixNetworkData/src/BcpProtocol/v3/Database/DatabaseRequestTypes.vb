@@ -125,6 +125,7 @@ Namespace BcpProtocol.v3.Database
         Private m_JobName As String
         Private m_AutoResetTimeOutWhenProgressChanged As Boolean = True
         Private m_LastJobProgressValue As Integer
+        Private m_StateLock As New Object
 
 
         '-------------------------------------------------------------------------------------
@@ -206,11 +207,13 @@ Namespace BcpProtocol.v3.Database
                 ' This is also the longest delay before the loop notices a final state or the
                 ' timeout flag.
                 Threading.Thread.Sleep(m_PollInterval \ 2)
-                If m_TimeOut Then
-                    m_JobState = DatabaseJobState.TimeOut
-                    m_TimeOut = False
-                    Exit Do
-                End If
+                SyncLock m_StateLock
+                    If m_TimeOut Then
+                        m_JobState = DatabaseJobState.TimeOut
+                        m_TimeOut = False
+                        Exit Do
+                    End If
+                End SyncLock
             Loop
 
             ' The timers are disposed here and never recreated in this class.
@@ -238,8 +241,12 @@ Namespace BcpProtocol.v3.Database
             ' Retrieve the result from the server.
             Dim response As GetJobStateSuccessResponse = transaction.ResponseObject
 
-            ' Set the JobState property.
-            m_JobState = response.JobState
+            ' Set the JobState property, unless the wait has already ended in a timeout.
+            SyncLock m_StateLock
+                If m_JobState <> DatabaseJobState.TimeOut Then
+                    m_JobState = response.JobState
+                End If
+            End SyncLock
 
             ' Set the flag indicating that the state has already been read.
             m_StateRead = True
