@@ -587,12 +587,14 @@ Public NotInheritable Class DatabaseFileHelper
             Dim objectName As String = baseName & indexStr
             Dim subData As Byte() = Nothing
 
-            ' A failure to read a part is treated the same as a missing part: the loop ends
-            ' and the bytes gathered so far are returned.
+            ' A failure to read the first part is treated the same as a missing part. A
+            ' failure to read a later part is passed on to the caller.
             Try
                 subData = GetFileData(owner, objectName)
             Catch e As Exception
-
+                If index > 0 Then
+                    Throw
+                End If
             End Try
 
             If subData Is Nothing Then
