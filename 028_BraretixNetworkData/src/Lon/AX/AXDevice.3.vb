@@ -66,10 +66,10 @@ Public Class AXDevice
 
         'LonWorks subnetId
         param = EnumTools.GetEnumMemberDescription(GetType(NetworkTreeBuildOptions), NetworkTreeBuildOptions.LonworksSubnetId)
-        m_SubnetId = XmlTools.GetAttributeValue(param, xmlNode, False)
+        m_SubnetId = XmlTools.GetAttributeValue(param, xmlNode, 0)
         'LonWorks nodeId
         param = EnumTools.GetEnumMemberDescription(GetType(NetworkTreeBuildOptions), NetworkTreeBuildOptions.LonworksNodeId)
-        m_NodeId = XmlTools.GetAttributeValue(param, xmlNode, False)
+        m_NodeId = XmlTools.GetAttributeValue(param, xmlNode, 0)
         ' With a template, the collections are created inside InitializeFromDeviceTemplate.
         ' Without one, they are created here and the loader is given the object count, 0 when the
         ' count attribute is missing.
