@@ -198,8 +198,8 @@ Namespace Lon.AX
             Me.m_NeuronId = XmlTools.GetAttributeValue(EnumTools.GetEnumMemberDescription(GetType(NetworkTreeBuildOptions), NetworkTreeBuildOptions.NeuronId), xmlNode, String.Empty)
             Me.m_State = XmlTools.GetAttributeValue(EnumTools.GetEnumMemberDescription(GetType(NetworkTreeBuildOptions), NetworkTreeBuildOptions.DeviceState), xmlNode, DeviceState.Undefined)
             Me.m_Commissionned = XmlTools.GetAttributeValue(EnumTools.GetEnumMemberDescription(GetType(NetworkTreeBuildOptions), NetworkTreeBuildOptions.Commissionned), xmlNode, False)
-            Me.SubnetId = XmlTools.GetAttributeValue(EnumTools.GetEnumMemberDescription(GetType(NetworkTreeBuildOptions), NetworkTreeBuildOptions.LonworksSubnetId), xmlNode, False)
-            Me.NodeId = XmlTools.GetAttributeValue(EnumTools.GetEnumMemberDescription(GetType(NetworkTreeBuildOptions), NetworkTreeBuildOptions.LonworksNodeId), xmlNode, False)
+            Me.SubnetId = XmlTools.GetAttributeValue(EnumTools.GetEnumMemberDescription(GetType(NetworkTreeBuildOptions), NetworkTreeBuildOptions.LonworksSubnetId), xmlNode, 0)
+            Me.NodeId = XmlTools.GetAttributeValue(EnumTools.GetEnumMemberDescription(GetType(NetworkTreeBuildOptions), NetworkTreeBuildOptions.LonworksNodeId), xmlNode, 0)
 
             ' When a template exists for the program ID, LMOs and NVs load from its XML.
             ' Otherwise, default collections are created and the LMO count comes from the
@@ -269,8 +269,8 @@ Namespace Lon.AX
         '''     A string containing the xml device template.
         ''' </param>
         Public Overrides Sub InitializeFromDeviceTemplate(ByVal templateFileXml As String)
-            ' While the flag is set, a template found for a new program ID after Commission or
-            ' SetProgramId is ignored.
+            ' Commission and SetProgramId clear the flag, so that a template found for a new
+            ' program ID is loaded.
             If Me.m_HasBeenInitializedWithTemplate Then
                 'The device has already been initialized from a template
                 Exit Sub
@@ -429,6 +429,7 @@ Namespace Lon.AX
                 Dim previousProgramId As ProgramIdInfo = Me.m_ProgramId
                 Try
                     Me.m_ProgramId = programId
+                    Me.m_HasBeenInitializedWithTemplate = False
                     ' If template loading throws, the program ID is restored and the exception
                     ' rethrown. The server-side commissioning is not undone.
                     Me.InitializeFromXmlDeviceTemplate()
@@ -459,6 +460,7 @@ Namespace Lon.AX
             ' No commissioning happens here. Unlike Commission, a template failure leaves the new
             ' program ID in place.
             Me.m_ProgramId = programId
+            Me.m_HasBeenInitializedWithTemplate = False
             Me.InitializeFromXmlDeviceTemplate()
         End Sub
 #Region " ICustomPropertyProvider Implementation "
