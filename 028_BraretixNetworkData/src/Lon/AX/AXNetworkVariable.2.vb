@@ -484,7 +484,7 @@ Namespace Lon.AX
 
 			' m_Type must already be the new type here. ChangeFormat ignores formats whose size
 			' differs from Length, and Length reads Type.
-			ChangeFormat(newType, False)
+			ChangeFormat(newType.Clone(), False)
 			Format.ChangeToDefaultSI()
 			' Raise the type changed event
 			OnTypeChanged(EventArgs.Empty)
