@@ -438,7 +438,7 @@ Namespace Lon.AX
             m_FormatName = newType.FullFormatName
             ' ChangeFormat checks the size against Me.Length, which is now read from the type set
             ' just above.
-            ChangeFormat(newType, False)
+            ChangeFormat(newType.Clone(), False)
             ' The format always ends up in default SI units after a type change.
             Me.Format.ChangeToDefaultSI()
             OnTypeChanged(EventArgs.Empty)
