@@ -347,6 +347,8 @@ Namespace Lon.AX
         Private Sub LoadInitialDeviceFromNetworkTree(deviceHandle As String)
             Dim network As LonNetwork
 
+            m_InitialDevice = Nothing
+
             For Each network In Networks
                 ' The first network containing a match wins, and the loop stops there.
                 m_InitialDevice = DirectCast(GetDeviceFromHandle(network, deviceHandle), LonDevice)
