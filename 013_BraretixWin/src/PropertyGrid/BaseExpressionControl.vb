@@ -79,8 +79,8 @@ Public Class BaseExpressionControl
         Dim expression As String
 
         If m_IsMultiLine Then
-            ' The multi-line text keeps its CR characters here and only LF is removed.
-            expression = m_MultiLineText.Replace(vbLf, String.Empty)
+            ' The multi-line text keeps its LF characters here and only CR is removed.
+            expression = m_MultiLineText.Replace(vbCr, String.Empty)
         Else
             expression = m_SingleLineText
         End If
