@@ -74,10 +74,13 @@ Public Class BaseExpressionLook
         'build up mode image on right
         If Not Me.ExpressionProperty Is Nothing AndAlso Not Me.ExpressionProperty.Expression Is Nothing AndAlso Me.ExpressionProperty.IsExpressionInError Then
             img = My.Resources.ModeError
-            valueRect2 = New Rectangle(valueRect.Right - img.Width - My.Resources.HasExpression.Width - 7, valueRect.Top, img.Width + 4, valueRect.Height)
+            Dim modeImg As Bitmap = My.Resources.HasExpression
+            valueRect2 = New Rectangle(valueRect.Right - img.Width - modeImg.Width - 7, valueRect.Top, img.Width + 4, valueRect.Height)
+            modeImg.Dispose()
             graphics.FillRectangle(solidBrush, valueRect2)
             valueRect2 = New Rectangle(valueRect2.Left, CInt(CDbl(valueRect.Top) + CDbl(valueRect.Height - CDbl(img.Height)) * 0.5), img.Width, img.Height)
             graphics.DrawImage(img, valueRect2)
+            img.Dispose()
         End If
 
 
@@ -93,6 +96,7 @@ Public Class BaseExpressionLook
 
         valueRect2 = New Rectangle(valueRect.Right - img.Width - 4, CInt(CDbl(valueRect.Top) + CDbl(valueRect.Height - CDbl(img.Height)) * 0.5), img.Width, img.Height)
         graphics.DrawImage(img, valueRect2)
+        img.Dispose()
         solidBrush.Dispose()
         solidBrush2.Dispose()
     End Sub
