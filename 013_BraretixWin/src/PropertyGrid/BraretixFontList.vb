@@ -28,8 +28,10 @@ Public Class BraretixFontList
     facename = item.Name
 
     rect = New Rectangle(e.Bounds.Left + 2, e.Bounds.Y + 2, SwatchWidth, e.Bounds.Height - 4)
-    e.Graphics.FillRectangle(New SolidBrush(SystemColors.Control), rect)
-    e.Graphics.DrawRectangle(New Pen(Me.ForeColor, 1.5F), rect)
+    Using swatchBrush As New SolidBrush(SystemColors.Control), borderPen As New Pen(Me.ForeColor, 1.5F)
+      e.Graphics.FillRectangle(swatchBrush, rect)
+      e.Graphics.DrawRectangle(borderPen, rect)
+    End Using
 
     ' The sample uses the item's family at the list box's own font size, so every row lines up
     ' with the fixed 20-pixel item height.
