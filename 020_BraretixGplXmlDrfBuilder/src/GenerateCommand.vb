@@ -265,9 +265,9 @@ Public Class GenerateCommand
         ' First print the applied command line
         ' 
         Console.WriteLine("")
-        ' The +5 skips the four characters of ".exe" and the one after it, so only the
-        ' arguments are echoed.
-        Console.WriteLine("Command:{0}", Environment.CommandLine.Substring(Environment.CommandLine.IndexOf(".exe") + 5))
+        ' Only the arguments are echoed, without the program name.
+        Dim commandArgs As String() = Environment.GetCommandLineArgs()
+        Console.WriteLine("Command:{0}", String.Join(" ", commandArgs, 1, commandArgs.Length - 1))
         Console.WriteLine("")
         Console.WriteLine("Generating Xml Drf sets:")
         ' 
