@@ -56,4 +56,15 @@ Public Class ToolboxBuildTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub AToolboxProjectWhoseFileIsGoneIsOfferedForSaving()
+        Using folder As New TempFolder()
+            Dim toolbox As New ToolboxModel.Component() With {.File = Path.Combine(folder.Path, "PumpTools.tbx")}
+            toolbox.Save()
+            File.Delete(toolbox.File)
+            ' As closing the toolbox asks whether to save it: the file to compare with is gone, so the edits are not dropped.
+            Assert.True(toolbox.HasChanged())
+        End Using
+    End Sub
+
 End Class
