@@ -97,7 +97,7 @@ Namespace Forms
 
         Protected Overridable Function OpenHelpTopic(helpTopicFilename As String) As Integer
             Dim helpProcess As Process = Process.Start(helpTopicFilename)
-            Return helpProcess.Id
+            Return If(helpProcess Is Nothing, 1, helpProcess.Id)
         End Function
     End Class
 
