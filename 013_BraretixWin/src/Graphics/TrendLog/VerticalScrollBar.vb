@@ -35,7 +35,7 @@ Namespace Graphics.TrendLog
 			Dim ptControls() As Single = _
 					{barBounds.Left + 2, _
 					 barBounds.Left + 4 + 2, _
-					 barBounds.Top + (barLength / 2) + IIf(Me.SelectedOnMouseDown, 1, 0)}
+					 barBounds.Top + (barLength / 2)}
 
 			Using br = New Drawing2D.LinearGradientBrush(barBounds, Me.GetGradientColor(), Me.Axis.Color, Drawing2D.LinearGradientMode.Horizontal)
 				g.FillRectangle(br, barBounds)
