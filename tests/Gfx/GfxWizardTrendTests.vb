@@ -106,6 +106,44 @@ Public Class GfxWizardTrendTests
     End Sub
 
     <Fact>
+    Public Sub AClickAboveTheVerticalScrollBarOfAZoomedLiveTrendLogMovesTheBarAndTheValuesUp()
+        WithController1(
+            Sub(main, app)
+                Dim block As New Shapes.Blocks.LiveTrendLog() With {.LogInterval = 201}
+                CType(app.ProjectManager.Project.Documents(0), DrawingDocument).Shapes.Add(block)
+                app.UIPlatform.GetType().GetMethod("OnViewLiveTrendLog", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(app.UIPlatform, {Nothing, block})
+                Dim trendLog = Application.OpenForms.OfType(Of Forms.TrendLogView)().Single()
+                trendLog.TrendLogManager.AutoRange = False
+                For Each value In {20.0, 30.0, 10.0}
+                    Threading.Thread.Sleep(250) ' past the block's log interval
+                    block.UpdateDebugValue(CType(block.InputPorts(0), Shapes.Blocks.IInputPort), value)
+                    Application.DoEvents()
+                Next
+                For i = 1 To 8 ' Zoom In on the value axes until only part of their range shows
+                    trendLog.TrendLogManager.ZoomInAllVerticalAxis()
+                Next
+                Dim axis = trendLog.TrendLogManager.VerticalAxis(0)
+                Dim bar = axis.ScrollBar
+                Assert.True(bar.Visible)
+                Dim chart = trendLog.Controls.Find("TrendLogControl1", True).Single()
+                Dim barBounds = Function() CType(bar.GetType().GetProperty("Bounds", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(bar), Drawing.RectangleF)
+                bar.Value = bar.Maximum / 2
+                chart.Refresh()
+                Dim before = barBounds()
+                Dim lowestShown = axis.MappingInfo.SourceLocation
+                Assert.InRange(before.Top, axis.Location.Y, CSng(chart.Height)) ' on the axis, below its top
+
+                bar.Click(New Drawing.PointF(before.X + 4, before.Top - 10))
+                chart.Refresh()
+
+                Assert.True(axis.MappingInfo.SourceLocation > lowestShown, "the chart shows higher values")
+                Assert.True(barBounds().Top < before.Top, "the bar moves up, toward the click")
+                Assert.InRange(barBounds().Top, axis.Location.Y, before.Top)
+                trendLog.Close()
+            End Sub)
+    End Sub
+
+    <Fact>
     Public Sub ALiveTrendLogWindowClosedAfterItsMenuWasLeftWithEscapeLeavesNoDisposedMenuBarToTheNextClick()
         WithController1(
             Sub(main, app)
