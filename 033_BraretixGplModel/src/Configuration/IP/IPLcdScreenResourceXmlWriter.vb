@@ -60,9 +60,10 @@ Namespace Configuration.IP
             Dim xmlFav As XmlNode
 
             For Each groupView As FavoriteGroup In ObjectToWrite.ResourceManager.Favorites.Groups
-                ' Build the proper XPATH to fetch the correct group.
-                xpath = String.Format("//Favorites/Group[@name='{0}']", groupView.Name.Value)
-                xmlGroupView = node.SelectSingleNode(xpath)
+                ' The group is matched by its name attribute outside the XPath, so a name holding a
+                ' quote still finds it.
+                xpath = "//Favorites/Group"
+                xmlGroupView = node.SelectNodes(xpath).Cast(Of XmlNode)().FirstOrDefault(Function(g) g.Attributes("name") IsNot Nothing AndAlso g.Attributes("name").Value = groupView.Name.Value)
                 For Each favItem As Favorite In groupView.Favorites
                     'We check that it is not a Nothing in case it is not defined
                     If TypeOf favItem.Resource.Value Is IPResource Then
