@@ -225,14 +225,14 @@ Namespace Collections
         End Sub
 
         ''' <summary>
-        ''' Returns the count taken before the add, as required by IList.Add. Both happen under one
-        ''' lock, so no other add can come in between.
+        ''' Returns the count taken before the add, as required by IList.Add, or -1 when the list
+        ''' rejected the item. Both happen under one lock, so no other add can come in between.
         ''' </summary>
         Private Function Add1(item As Object) As Integer Implements IList.Add
             SyncLock SyncRoot
                 Dim count As Integer = Me.Count
                 Add(item)
-                Return count
+                Return If(Me.Count > count, count, -1)
             End SyncLock
         End Function
 
