@@ -111,9 +111,9 @@ Namespace FileModification
 				' from an earlier file.
 				If Not node Is Nothing Then
 
-					' For a non-text node the value is its first text child; a node without one,
-					' such as an empty element, throws.
-					If Not (TypeOf node Is XmlText) Then
+					' For a node other than text or an attribute the value is its first text child; a
+					' node without one, such as an empty element, throws.
+					If Not (TypeOf node Is XmlText) AndAlso Not (TypeOf node Is XmlAttribute) Then
 						node = node.SelectSingleNode("text()")
 					End If
 
