@@ -94,6 +94,7 @@ Namespace Encryption
             m_ReflectInput = reflectInput
             m_ReflectOutput = reflectOutput
             HashSizeValue = BitsInHash
+            Initialize()
         End Sub
 
         Public Overrides Sub Initialize()
@@ -107,8 +108,8 @@ Namespace Encryption
         End Sub
 
         Protected Overrides Sub HashCore(ByVal array As Byte(), ByVal ibStart As Integer, ByVal cbSize As Integer)
-            ' This covers a first call without Initialize, where m_Hash would otherwise start at
-            ' 0. Later messages depend on Initialize being called between them to reset the
+            ' The constructor already calls Initialize; this check remains as a guard for a first
+            ' call. Later messages depend on Initialize being called between them to reset the
             ' register.
             If m_Table Is Nothing Then
                 Initialize()
