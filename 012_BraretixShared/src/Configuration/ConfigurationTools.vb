@@ -464,9 +464,8 @@ Namespace Configuration
           _AppFileWatcher = New System.IO.FileSystemWatcher(fileWatchDir, IO.Path.GetFileName(GetExeConfigFilename))
           _AppFileWatcher.EnableRaisingEvents = True
 
-          ' The default NotifyFilter includes LastWrite, so this is redundant, but it
-          ' shows which types of file system activity that we handle.
-          _AppFileWatcher.NotifyFilter = IO.NotifyFilters.LastWrite
+          ' LastWrite covers changes, and FileName covers the file being created or deleted.
+          _AppFileWatcher.NotifyFilter = IO.NotifyFilters.LastWrite Or IO.NotifyFilters.FileName
         Catch ex As Exception
           _Log.Log(NLog.LogLevel.Info, "Unable to create the FileSystemWatcher in the directory " & fileWatchDir, ex)
         End Try
