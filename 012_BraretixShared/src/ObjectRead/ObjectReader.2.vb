@@ -186,9 +186,9 @@ Namespace ObjectRead
       If readerType Is Nothing Then Throw New ArgumentNullException("readerType", String.Format("{0} argument cannot be null.", "readerType"))
 
       SyncLock m_RegisteredObjectReaders
-        m_CachedObjectReaderAssociations.Remove(objectType)
-        m_CachedObjectReaderTypes.Remove(objectType)
-        m_CachedResolvedObjectReaderTypes.Remove(objectType)
+        m_CachedObjectReaderAssociations.Clear()
+        m_CachedObjectReaderTypes.Clear()
+        m_CachedResolvedObjectReaderTypes.Clear()
         ' Returns False when the pair was not registered.
         Return m_RegisteredObjectReaders.Remove(New RuntimeTypeAssociation(objectType, readerType))
       End SyncLock
@@ -226,7 +226,7 @@ Namespace ObjectRead
     Public Function CreateReader(Of T As ObjectReader)(ByVal objectType As Type) As T
       If objectType Is Nothing Then Throw New ArgumentNullException("objectType", String.Format("{0} argument cannot be null.", "objectType"))
       Dim readerType As Type = Me.GetReaderType(Of T)(objectType)
-      If readerType Is Nothing Then Throw New InvalidOperationException(String.Format("{0} does not have a reader of type {1}.", objectType.FullName, "T"))
+      If readerType Is Nothing Then Throw New InvalidOperationException(String.Format("{0} does not have a reader of type {1}.", objectType.FullName, GetType(T).Name))
       ' The reader type needs a public parameterless constructor.
       Dim reader = DirectCast(Activator.CreateInstance(readerType), ObjectReader)
       ' The new reader resolves through this same resolver and its registrations.
