@@ -25,7 +25,7 @@ Namespace ObjectWrite
             ' A null writer type is accepted and yields HasWriter False, so the resolver skips the
             ' attribute. A non-null type must derive from ObjectWriter or construction fails.
             If writerType IsNot Nothing AndAlso Not GetType(ObjectWriter).IsAssignableFrom(writerType) Then
-                Throw New ArgumentException(String.Format("{0} does not inherit from {1}", writerType.FullName, GetType(ObjectWriter).Name), "Type")
+                Throw New ArgumentException(String.Format("{0} does not inherit from {1}", writerType.FullName, GetType(ObjectWriter).Name), NameOf(writerType))
             End If
 
             m_WriterType = writerType
