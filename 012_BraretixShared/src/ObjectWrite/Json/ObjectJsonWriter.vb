@@ -66,7 +66,7 @@ Public Class ObjectJsonWriterAttribute : Inherits ObjectWriterAttribute
     ' A Nothing type is accepted; any other must derive from ObjectJsonWriter, checked when the
     ' attribute is read through reflection.
     If readerType IsNot Nothing AndAlso Not GetType(ObjectJsonWriter).IsAssignableFrom(readerType) Then
-      Throw New ArgumentException(String.Format("{0} does not inherit from {1}", readerType.FullName, GetType(ObjectJsonWriter).Name), NameOf(Type))
+      Throw New ArgumentException(String.Format("{0} does not inherit from {1}", readerType.FullName, GetType(ObjectJsonWriter).Name), NameOf(readerType))
     End If
   End Sub
 
