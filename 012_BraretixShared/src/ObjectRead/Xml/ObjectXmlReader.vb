@@ -92,7 +92,7 @@ Namespace ObjectRead.Xml
     Public Sub New(ByVal readerType As Type)
       MyBase.New(readerType)
       ' Nothing is allowed and means the object type has no XML reader.
-      If readerType IsNot Nothing AndAlso Not GetType(ObjectXmlReader).IsAssignableFrom(readerType) Then Throw New ArgumentException(String.Format("{0} does not inherit from {1}", readerType.FullName, "ObjectXmlReader"), "Type")
+      If readerType IsNot Nothing AndAlso Not GetType(ObjectXmlReader).IsAssignableFrom(readerType) Then Throw New ArgumentException(String.Format("{0} does not inherit from {1}", readerType.FullName, "ObjectXmlReader"), NameOf(readerType))
     End Sub
 
   End Class
