@@ -21,7 +21,7 @@ Namespace ObjectRead
       ' Nothing is allowed and means no reader, as HasReader reports; any other type must derive
       ' from ObjectReader.
       If readerType IsNot Nothing AndAlso Not GetType(ObjectReader).IsAssignableFrom(readerType) Then
-        Throw New ArgumentException(String.Format("{0} does not inherit from {1}", readerType.FullName, GetType(ObjectReader).Name), "Type")
+        Throw New ArgumentException(String.Format("{0} does not inherit from {1}", readerType.FullName, GetType(ObjectReader).Name), NameOf(readerType))
       End If
 
       ' So ReaderType is always Nothing or an ObjectReader type.
