@@ -13,7 +13,7 @@ Namespace ObjectRead.Json
       ' The base constructor already requires an ObjectReader; this narrows it to
       ' ObjectJsonReader, and Nothing is still allowed.
       If readerType IsNot Nothing AndAlso Not GetType(ObjectJsonReader).IsAssignableFrom(readerType) Then
-        Throw New ArgumentException(String.Format("{0} does not inherit from {1}", readerType.FullName, GetType(ObjectJsonReader).Name), "Type")
+        Throw New ArgumentException(String.Format("{0} does not inherit from {1}", readerType.FullName, GetType(ObjectJsonReader).Name), NameOf(readerType))
       End If
     End Sub
 
