@@ -97,6 +97,37 @@ Public Class SharedTests
         Assert.False(target.IsBound)
     End Sub
 
+    <Fact>
+    Public Sub AnUnboundBindingIsNoLongerInSync()
+        Dim source As New ValueSource With {.Value = 3}
+        Dim target As New GenericProperty(Of Integer)(Nothing, "Level", 0)
+        Dim binding As IBinding = New TestBindingManager().CreateBinding(source, target, New BindingCreationOptions())
+        Dim changes As Integer = 0
+        AddHandler binding.IsInSyncChanged, Sub(sender, e) changes += 1
+
+        binding.Unbind()
+
+        Assert.False(binding.IsInSync)
+        Assert.Equal(1, changes)
+    End Sub
+
+#End Region
+
+#Region " Lists "
+
+    <Fact>
+    Public Sub RemoveAtTakesOutTheItemAtThatIndexWhenItsValueAlsoComesEarlier()
+        Dim list As New PowerList(Of String)()
+        list.AddRange({"a", "b", "a", "c"})
+        Dim removedAt As New List(Of Integer)
+        AddHandler list.Removed, Sub(sender, e) removedAt.Add(e.Index)
+
+        list.RemoveAt(2)
+
+        Assert.Equal({"a", "b", "c"}, list.ToArray())
+        Assert.Equal({2}, removedAt.ToArray())
+    End Sub
+
 #End Region
 
 #Region " Trees "
@@ -160,6 +191,16 @@ Public Class SharedTests
         analyzer.ObjectDiffMode = JsonDiffMode.AllKeys
         Assert.Contains(analyzer.Analyze(actual, expected)(0).InnerDiffs, Function(d) d.DiffType = JsonDiffType.ObjectPropertyMissing)
         Assert.Empty(analyzer.Analyze(actual, actual.DeepClone()))
+    End Sub
+
+    <Fact>
+    Public Sub WritingAValueAtAPathThatAlreadyHoldsOneReplacesIt()
+        Dim body = JObject.Parse("{""alarm"":{""event-detection-enable"":true,""limit"":2}}")
+
+        JsonTools.WriteElementValueFromPath(body, "alarm\event-detection-enable", False)
+
+        Assert.False(body("alarm")("event-detection-enable").Value(Of Boolean)())
+        Assert.Equal(2, body("alarm")("limit").Value(Of Integer)())
     End Sub
 
 #End Region
