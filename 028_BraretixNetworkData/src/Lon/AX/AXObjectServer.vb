@@ -477,12 +477,13 @@ Namespace Lon.AX
         ''' <param name="deviceHandle">The device handle.</param>
         Private Sub LoadInitialDeviceFromNetworkTree(ByVal deviceHandle As String)
 
+            m_InitialDevice = Nothing
+
             ' inspect each of the network.
             For Each net As LonNetwork In Networks
 
-                ' Reassigned for each network, so a miss leaves Nothing; with no networks, the
-                ' previous value is kept. Only the tree already built is searched; nothing here
-                ' loads it.
+                ' Reassigned for each network, so a miss leaves Nothing, as do no networks. Only
+                ' the tree already built is searched; nothing here loads it.
                 m_InitialDevice = CType(GetDeviceFromHandle(net, deviceHandle), LonDevice)
 
                 ' Exit if we found the device.
