@@ -529,7 +529,7 @@ Namespace Lon.Lns
 					' Length of the new type, re-read from LNS.
 					m_Type = Nothing
 					m_Length = -1
-					ChangeFormat(newType, True)
+					ChangeFormat(newType.Clone(), True)
 					Format.ChangeToDefaultSI()
 					' Only support level 2 writes the SI data, while level 1 still counts as
 					' changeable in IsChangeableType.
