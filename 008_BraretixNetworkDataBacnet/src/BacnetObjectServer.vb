@@ -350,6 +350,7 @@ Public Class BacnetObjectServer
     ''' holds the handle.
     ''' </summary>
     Private Sub LoadInitialDeviceFromNetworkTree(deviceHandle As String)
+        m_InitialDevice = Nothing
         For Each network As BacnetNetwork In Me.Networks
             m_InitialDevice = DirectCast(Me.GetDeviceFromHandle(network, deviceHandle), BacnetDevice)
             If m_InitialDevice IsNot Nothing Then
