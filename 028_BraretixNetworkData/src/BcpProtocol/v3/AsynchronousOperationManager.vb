@@ -12,6 +12,7 @@ Namespace BcpProtocol.v3
         Private m_ResponsesToProcess As New Queue(Of Object)
         Private m_CheckThread As Threading.Thread
         Private m_ResetEvent As Threading.AutoResetEvent
+        Private m_StopLock As New Object
 
         Public ReadOnly Property CommunicationManager As BcpCommunicationManager
             Get
@@ -46,11 +47,11 @@ Namespace BcpProtocol.v3
         Public Sub Start()
             If Not m_Running Then
                 m_ResetEvent = New Threading.AutoResetEvent(False)
+                m_ResponsesToProcess.Clear()
                 AddHandler m_CommunicationManager.MessageReceived, AddressOf OnMessageReceived
                 InternalStart()
 
                 m_CheckThread = New Threading.Thread(AddressOf OnCheckMessages)
-                m_ResponsesToProcess.Clear()
 
                 If m_DurationTimer IsNot Nothing Then
                     AddHandler m_DurationTimer.Elapsed, AddressOf OnTimerElapsed
@@ -69,8 +70,14 @@ Namespace BcpProtocol.v3
         End Sub
 
         Public Sub [Stop]()
-            If m_Running Then
+            ' Only the caller that turns m_Running off goes on, so a timeout and a Stop at the
+            ' same time finish the operation once.
+            Dim wasRunning As Boolean
+            SyncLock m_StopLock
+                wasRunning = m_Running
                 m_Running = False
+            End SyncLock
+            If wasRunning Then
                 RemoveHandler m_CommunicationManager.MessageReceived, AddressOf OnMessageReceived
 
                 ' Wakes the check thread so it sees m_Running as False and leaves its loop.
