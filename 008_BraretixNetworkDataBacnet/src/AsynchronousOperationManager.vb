@@ -18,6 +18,7 @@ Public MustInherit Class AsynchronousOperationManager
     Private m_ResponsesToProcess As Queue(Of Object)
     Private m_CheckThread As Thread
     Private m_ResetEvent As AutoResetEvent
+    Private m_StopLock As New Object
     Public Event ProcessFinished(sender As Object, e As EventArgs)
 
     Protected Sub New(server As BacnetObjectServer, timeOut As Integer)
@@ -36,11 +37,11 @@ Public MustInherit Class AsynchronousOperationManager
     Public Sub Start()
         If (Not m_Running) Then
             Me.m_ResetEvent = New AutoResetEvent(False)
+            Me.m_ResponsesToProcess.Clear()
             AddHandler Me.m_Server.CommunicationManager.MessageReceived, New BcpCommunicationManager.MessageReceivedEventHandler(AddressOf OnMessageReceived)
             Me.InternalStart()
 
             Me.m_CheckThread = New Thread(AddressOf OnCheckMessages)
-            Me.m_ResponsesToProcess.Clear()
             If Me.m_DurationTimer IsNot Nothing Then
                 AddHandler Me.m_DurationTimer.Elapsed, AddressOf OnTimerElapsed
                 ' Elapsed is marshalled through the server's Synchronizer, so a timeout runs
@@ -58,8 +59,14 @@ Public MustInherit Class AsynchronousOperationManager
     End Sub
 
     Public Sub [Stop]()
-        If Me.m_Running Then
+        ' Only the caller that turns m_Running off goes on, so a timeout and a Stop at the same
+        ' time finish the operation once.
+        Dim wasRunning As Boolean
+        SyncLock m_StopLock
+            wasRunning = Me.m_Running
             Me.m_Running = False
+        End SyncLock
+        If wasRunning Then
             RemoveHandler Me.m_Server.CommunicationManager.MessageReceived, New BcpCommunicationManager.MessageReceivedEventHandler(AddressOf OnMessageReceived)
             ' Wakes the worker so it sees m_Running as false and exits.
             m_ResetEvent.Set()
