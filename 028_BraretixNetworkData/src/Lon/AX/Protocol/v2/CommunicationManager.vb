@@ -134,6 +134,8 @@ Namespace Lon.AX.Protocol.v2
 
             Catch ex As SocketException
                 ErrorManager.LogErrorBackgroundOnly(ex)
+                Me.m_Client.Close()
+                Me.m_Client = Nothing
                 Throw
             Catch ex As InvalidOperationException
                 ErrorManager.LogErrorBackgroundOnly(ex)
@@ -160,6 +162,8 @@ Namespace Lon.AX.Protocol.v2
 
             Catch ex As SocketException
                 ErrorManager.LogErrorBackgroundOnly(ex)
+                Me.m_Client.Close()
+                Me.m_Client = Nothing
                 Throw
             Catch ex As InvalidOperationException
                 ErrorManager.LogErrorBackgroundOnly(ex)
@@ -298,7 +302,7 @@ Namespace Lon.AX.Protocol.v2
 
         Public Sub Disconnect()
             If m_Stream IsNot Nothing Then
-                m_Stream.Close(m_TimeOut)
+                m_Stream.Close(m_TimeOut * 1000)
                 m_Stream.Dispose()
                 m_Stream = Nothing
             End If
