@@ -1,7 +1,7 @@
 Imports System.Windows.Forms
 Imports Braretix.Scheduler
 
-''' <summary>Editing in the Scheduler's (011) main window: the value editor of a numeric event.</summary>
+''' <summary>Editing in the Scheduler's (011) main window: the value editor of a numeric event, the default value box of an integer schedule.</summary>
 Public Class SchedulerEditingTests
 
     <Fact>
@@ -20,6 +20,46 @@ Public Class SchedulerEditingTests
             Assert.Equal("25", box.Text)
             ' The key stops there: the box does not also delete the digit after the caret.
             Assert.True(key.SuppressKeyPress)
+            form.Close()
+        End Using
+        SchedulerApplication.Instance?.Dispose()
+    End Sub
+
+    <Fact>
+    Public Sub ANumberTypedAsTheDefaultOfAnIntegerScheduleIsStoredAsTyped()
+        SchedulerApplicationRuntimeManager.InitializeDll(New String() {}, True)
+        Using form As New Main(), box As New ComboBox()
+            form.Controls.Add(box)
+            form.Show()
+            Application.DoEvents()
+            Dim schedule As New Model.Data.Bacnet.BacnetSchedule(Model.Enums.ScheduleType.SignedInteger, 3, 0)
+            Using manager As New UI.Managers.ValueManager(SchedulerApplication.Instance, box, True) With {.Schedule = schedule}
+                ' 16777217 has no Single of its own.
+                box.Text = "16777217"
+                Assert.Equal(Of Object)(16777217, schedule.DefaultValue)
+            End Using
+            form.Close()
+        End Using
+        SchedulerApplication.Instance?.Dispose()
+    End Sub
+
+    <Fact>
+    Public Sub EnterOnAFractionInTheDefaultOfAnIntegerScheduleLeavesTheBoxWorking()
+        SchedulerApplicationRuntimeManager.InitializeDll(New String() {}, True)
+        Using form As New Main(), box As New ComboBox() With {.Text = "2.5"}
+            form.Controls.Add(box)
+            form.Show()
+            Application.DoEvents()
+            Dim schedule As New Model.Data.Bacnet.BacnetSchedule(Model.Enums.ScheduleType.SignedInteger, 3, 0)
+            Using manager As New UI.Managers.ValueManager(SchedulerApplication.Instance, box, True) With {.Schedule = schedule}
+                ' Enter in the box, as the user presses it.
+                Dim pressEnter = Sub() GetType(ComboBox).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(box, New Object() {New KeyEventArgs(Keys.Enter)})
+                pressEnter()
+                ' The next value typed and entered is taken.
+                box.Text = "7"
+                pressEnter()
+                Assert.Equal(Of Object)(7, schedule.DefaultValue)
+            End Using
             form.Close()
         End Using
         SchedulerApplication.Instance?.Dispose()
