@@ -88,7 +88,7 @@ Namespace Serialization.Xml
 
         Public Overrides Function Read(ByVal reader As ObjectReader) As Object
             If m_Type Is Nothing OrElse m_Type Is GetType(String) OrElse m_Type Is GetType(Object) Then Return m_Text
-            If m_Type.IsEnum Then Return [Enum].ToObject(m_Type, CInt(m_Text))
+            If m_Type.IsEnum Then Return [Enum].ToObject(m_Type, Convert.ChangeType(m_Text, [Enum].GetUnderlyingType(m_Type), CultureInfo.InvariantCulture))
             If m_Type Is GetType(Date) Then Return Date.Parse(m_Text, CultureInfo.InvariantCulture, DateTimeStyles.RoundtripKind)
             If m_Type Is GetType(TimeSpan) Then Return TimeSpan.Parse(m_Text, CultureInfo.InvariantCulture)
             If m_Type Is GetType(Guid) Then Return New Guid(m_Text)
@@ -111,7 +111,7 @@ Namespace Serialization.Xml
         End Sub
 
         Public Overrides Function Read(ByVal reader As ObjectReader) As Object
-            Return [Enum].ToObject(m_Type, CInt(m_Text))
+            Return [Enum].ToObject(m_Type, Convert.ChangeType(m_Text, [Enum].GetUnderlyingType(m_Type), CultureInfo.InvariantCulture))
         End Function
 
     End Class
