@@ -33,6 +33,7 @@ Public Class BooleanOption
     Public Sub New(owner As Object, xmlNode As XmlNode)
         MyBase.new(owner, xmlNode)
         m_Value = CType(XmlTools.GetAttributeValue("defaultValue", xmlNode, "false"), Boolean)
+        m_OldValue = m_Value
     End Sub
 
     Public Overrides Sub Save(force As Boolean)
