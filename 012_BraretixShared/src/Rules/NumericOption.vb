@@ -68,6 +68,7 @@ Public Class NumericOption
         m_Value = Convert.ToDouble(XmlTools.GetAttributeValue("defaultValue", xmlNode, "0"), System.Globalization.CultureInfo.InvariantCulture)
         m_MinimumValue = Convert.ToDouble(XmlTools.GetAttributeValue("min", xmlNode, Double.MinValue.ToString(System.Globalization.CultureInfo.InvariantCulture)), System.Globalization.CultureInfo.InvariantCulture)
         m_MaximumValue = Convert.ToDouble(XmlTools.GetAttributeValue("max", xmlNode, Double.MaxValue.ToString(System.Globalization.CultureInfo.InvariantCulture)), System.Globalization.CultureInfo.InvariantCulture)
+        m_OldValue = m_Value
     End Sub
 
 #End Region
