@@ -1,0 +1,59 @@
+''' <summary>The query, option, number and serialization tools of part 012 (Braretix.Shared).</summary>
+Public Class SharedToolsTests
+
+    <Fact>
+    Public Sub QueryReaderSplitsAfterAnEscapedCaret()
+        ' A name ending in a caret is written with a doubled caret before the separator.
+        Dim query As String = Braretix.Shared.Queries.QueryFormatingHelper.EscapeReservedCharacters("a^") & "/b"
+        Dim reader As New Braretix.Shared.Queries.QueryReader(query)
+
+        Dim element As Braretix.Shared.Queries.IQueryElementInfo = reader.ReadElement()
+
+        Assert.Equal("a^", element.Name.Value)
+        Assert.Equal("b", reader.RemainingQuery)
+    End Sub
+
+    <Fact>
+    Public Sub StringOptionLoadedFromXmlIsUnchangedUntilEdited()
+        Dim document As New Xml.XmlDocument()
+        document.LoadXml("<Option name=""Prefix"" defaultValue=""North"" />")
+        Dim [option] As New Braretix.Shared.Rules.StringOption(Me, document.DocumentElement)
+
+        Assert.False([option].HasChanged())
+        [option].Cancel()
+        Assert.Equal("North", [option].Value)
+    End Sub
+
+    <Fact>
+    Public Sub NumberTextWithTrailingWordsIsNotANumber()
+        Dim result As Double
+
+        Assert.True(Braretix.Shared.Tools.NumberTools.TryParseDouble("12.5", result))
+        Assert.Equal(12.5, result)
+        Assert.False(Braretix.Shared.Tools.NumberTools.TryParseDouble("12 apples", result))
+    End Sub
+
+    Public Enum Distance As Long
+        Near = 1
+        Far = 5000000000L
+    End Enum
+
+    <Serializable>
+    Public Class Trip
+        Public Length As Distance
+    End Class
+
+    <Fact>
+    Public Sub XmlFormatterRoundTripKeepsA64BitEnumValue()
+        Dim formatter As New Braretix.Shared.Serialization.Xml.XmlFormatter(False)
+        Dim copy As Trip
+        Using stream As New MemoryStream()
+            formatter.Serialize(stream, New Trip With {.Length = Distance.Far})
+            stream.Position = 0
+            copy = DirectCast(formatter.Deserialize(stream), Trip)
+        End Using
+
+        Assert.Equal(Distance.Far, copy.Length)
+    End Sub
+
+End Class
