@@ -201,13 +201,15 @@ Public Class DynamicAttributeCollection
     Public Function GetAttributes(Of T)(ByVal inherit As Boolean) As List(Of T)
         Dim attributes As New List(Of T)()
 
-        For Each attribute As Attribute In Me.m_Attributes
-            If inherit AndAlso GetType(T).IsAssignableFrom(attribute.GetType()) Then
-                attributes.Add(CType(CObj(attribute), T))
-            ElseIf Not inherit AndAlso attribute.GetType() Is GetType(T) Then
-                attributes.Add(CType(CObj(attribute), T))
-            End If
-        Next
+        SyncLock Me.m_Lock
+            For Each attribute As Attribute In Me.m_Attributes
+                If inherit AndAlso GetType(T).IsAssignableFrom(attribute.GetType()) Then
+                    attributes.Add(CType(CObj(attribute), T))
+                ElseIf Not inherit AndAlso attribute.GetType() Is GetType(T) Then
+                    attributes.Add(CType(CObj(attribute), T))
+                End If
+            Next
+        End SyncLock
 
         Return attributes
     End Function
