@@ -259,7 +259,7 @@ Namespace Properties
             If isEmptied Then
                 'If after change operation no more attrbute exists in the entry collection,
                 ' remove the entry (or associate attribute collection) from this dictionary
-                RemoveEntry(key)
+                RemoveEntryIfEmpty(key, collection)
             End If
         End Sub
 
