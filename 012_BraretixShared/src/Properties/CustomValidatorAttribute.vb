@@ -114,7 +114,7 @@ Namespace Properties
             If methodInfo IsNot Nothing AndAlso methodInfo.GetParameters().Length = 2 Then
 
                 'More specific signature validation
-                If Not GetType(ObjectProperty).IsAssignableFrom(methodInfo.GetParameters()(0).ParameterType) Then
+                If Not methodInfo.GetParameters()(0).ParameterType.IsAssignableFrom(prop.GetType()) Then
                     'throw the exception below
                 Else
                     isValid = True
