@@ -265,15 +265,15 @@ Namespace Properties
             Dim bindingFlags As BindingFlags = BindingFlags.Public Or BindingFlags.NonPublic Or If(Me.[Static], BindingFlags.[Static], BindingFlags.Instance)
             Dim methodInfo As MethodInfo = prop.Owner.GetType().GetMethod(Me.MethodName, bindingFlags)
 
-            ' Accepted shapes: no parameters, or one parameter of type ObjectProperty or a type
-            ' derived from it. The return type must be List(Of PropertyEnumMember) or derived from
+            ' Accepted shapes: no parameters, or one parameter of the property's type or a base
+            ' type of it. The return type must be List(Of PropertyEnumMember) or derived from
             ' it.
             If methodInfo Is Nothing Then
                 'throw the exception below
             ElseIf methodInfo.GetParameters().Length <= 1 Then
 
                 'More specific signature validation (i.e. needs to be looked at from the method return type and allowed parameters)
-                If methodInfo.GetParameters().Count = 1 AndAlso Not GetType(ObjectProperty).IsAssignableFrom(methodInfo.GetParameters()(0).ParameterType) Then
+                If methodInfo.GetParameters().Count = 1 AndAlso Not methodInfo.GetParameters()(0).ParameterType.IsAssignableFrom(prop.GetType()) Then
                     'throw the exception below
                 ElseIf Not GetType(List(Of PropertyEnumMember)).IsAssignableFrom(methodInfo.ReturnType) Then
                     'throw the exception below
