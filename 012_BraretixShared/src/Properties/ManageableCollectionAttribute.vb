@@ -124,7 +124,7 @@ Namespace Properties
             ElseIf methodInfo.GetParameters().Length = 1 Then
 
                 'More specific signature validation
-                If Not GetType(ObjectProperty).IsAssignableFrom(methodInfo.GetParameters()(0).ParameterType) Then
+                If Not methodInfo.GetParameters()(0).ParameterType.IsAssignableFrom(prop.GetType()) Then
                     'throw the exception below
                 ElseIf Not GetType(List(Of Type)).IsAssignableFrom(methodInfo.ReturnType) Then
                     'throw the exception below
@@ -165,7 +165,7 @@ Namespace Properties
             ElseIf methodInfo.GetParameters().Length = 3 Then
 
                 'More specific signature validation
-                If Not GetType(ObjectProperty).IsAssignableFrom(methodInfo.GetParameters()(0).ParameterType) Then
+                If Not methodInfo.GetParameters()(0).ParameterType.IsAssignableFrom(prop.GetType()) Then
                     'throw the exception below
                 ElseIf Not GetType(Type).IsAssignableFrom(methodInfo.GetParameters()(1).ParameterType) Then
                     'throw the exception below
@@ -205,7 +205,7 @@ Namespace Properties
             ElseIf methodInfo.GetParameters().Length = 2 Then
 
                 'More specific signature validation
-                If Not GetType(ObjectProperty).IsAssignableFrom(methodInfo.GetParameters()(0).ParameterType) Then
+                If Not methodInfo.GetParameters()(0).ParameterType.IsAssignableFrom(prop.GetType()) Then
                     'throw the exception below
                 ElseIf Not GetType(Object).IsAssignableFrom(methodInfo.GetParameters()(1).ParameterType) Then
                     'throw the exception below
