@@ -265,4 +265,33 @@ Public Class SharedTests
 
 #End Region
 
+#Region " Properties "
+
+    <Fact>
+    Public Sub ListOfEnumValuesReadsBackFromXml()
+        Dim days As New GenericProperty(Of List(Of DayOfWeek))(Nothing, "Days", New List(Of DayOfWeek) From {DayOfWeek.Monday, DayOfWeek.Friday})
+        Dim document As New System.Xml.XmlDocument()
+        Dim root As System.Xml.XmlNode = document.AppendChild(document.CreateElement("Root"))
+        ObjectPropertyXmlHelper.WriteToXmlNode(days, root, Nothing)
+
+        Dim copy As New GenericProperty(Of List(Of DayOfWeek))(Nothing, "Days", New List(Of DayOfWeek))
+        ObjectPropertyXmlHelper.ReadFromXmlNode(copy, root, False, Nothing)
+
+        Assert.Equal(New DayOfWeek() {DayOfWeek.Monday, DayOfWeek.Friday}, copy.Value.ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub ItemOfUniqueNamesCollectionCanChangeTheCaseOfItsName()
+        Dim items As New ObjectPropertyContainerCollection(Of Component) With {.EnsureNamesUnique = True}
+        Dim pump As New Component("Pump")
+        items.Add(pump)
+        items.Add(New Component("Fan"))
+
+        pump.Name.Value = "PUMP"
+        Assert.Equal("PUMP", pump.Name.Value)
+        Assert.Throws(Of ArgumentException)(Sub() pump.Name.Value = "fan")
+    End Sub
+
+#End Region
+
 End Class
