@@ -27,31 +27,18 @@ Public Class SchedulerEditingTests
 
     <Fact>
     Public Sub ANumberTypedAsTheDefaultOfAnIntegerScheduleIsStoredAsTyped()
-        SchedulerApplicationRuntimeManager.InitializeDll(New String() {}, True)
-        Using form As New Main(), box As New ComboBox()
-            form.Controls.Add(box)
-            form.Show()
-            Application.DoEvents()
-            Dim schedule As New Model.Data.Bacnet.BacnetSchedule(Model.Enums.ScheduleType.SignedInteger, 3, 0)
-            Using manager As New UI.Managers.ValueManager(SchedulerApplication.Instance, box, True) With {.Schedule = schedule}
+        WithIntegerScheduleDefaultBox("",
+            Sub(box, schedule)
                 ' 16777217 has no Single of its own.
                 box.Text = "16777217"
                 Assert.Equal(Of Object)(16777217, schedule.DefaultValue)
-            End Using
-            form.Close()
-        End Using
-        SchedulerApplication.Instance?.Dispose()
+            End Sub)
     End Sub
 
     <Fact>
     Public Sub EnterOnAFractionInTheDefaultOfAnIntegerScheduleLeavesTheBoxWorking()
-        SchedulerApplicationRuntimeManager.InitializeDll(New String() {}, True)
-        Using form As New Main(), box As New ComboBox() With {.Text = "2.5"}
-            form.Controls.Add(box)
-            form.Show()
-            Application.DoEvents()
-            Dim schedule As New Model.Data.Bacnet.BacnetSchedule(Model.Enums.ScheduleType.SignedInteger, 3, 0)
-            Using manager As New UI.Managers.ValueManager(SchedulerApplication.Instance, box, True) With {.Schedule = schedule}
+        WithIntegerScheduleDefaultBox("2.5",
+            Sub(box, schedule)
                 ' Enter in the box, as the user presses it.
                 Dim pressEnter = Sub() GetType(ComboBox).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(box, New Object() {New KeyEventArgs(Keys.Enter)})
                 pressEnter()
@@ -59,6 +46,19 @@ Public Class SchedulerEditingTests
                 box.Text = "7"
                 pressEnter()
                 Assert.Equal(Of Object)(7, schedule.DefaultValue)
+            End Sub)
+    End Sub
+
+    ''' <summary>Runs the test on a box with this text in the main window, bound as the default value box of a new integer schedule.</summary>
+    Private Shared Sub WithIntegerScheduleDefaultBox(text As String, test As Action(Of ComboBox, Model.Data.Bacnet.BacnetSchedule))
+        SchedulerApplicationRuntimeManager.InitializeDll(New String() {}, True)
+        Using form As New Main(), box As New ComboBox() With {.Text = text}
+            form.Controls.Add(box)
+            form.Show()
+            Application.DoEvents()
+            Dim schedule As New Model.Data.Bacnet.BacnetSchedule(Model.Enums.ScheduleType.SignedInteger, 3, 0)
+            Using manager As New UI.Managers.ValueManager(SchedulerApplication.Instance, box, True) With {.Schedule = schedule}
+                test(box, schedule)
             End Using
             form.Close()
         End Using

@@ -270,8 +270,8 @@ Public Class SharedTests
     <Fact>
     Public Sub ListOfEnumValuesReadsBackFromXml()
         Dim days As New GenericProperty(Of List(Of DayOfWeek))(Nothing, "Days", New List(Of DayOfWeek) From {DayOfWeek.Monday, DayOfWeek.Friday})
-        Dim document As New System.Xml.XmlDocument()
-        Dim root As System.Xml.XmlNode = document.AppendChild(document.CreateElement("Root"))
+        Dim document As New Xml.XmlDocument()
+        Dim root As Xml.XmlNode = document.AppendChild(document.CreateElement("Root"))
         ObjectPropertyXmlHelper.WriteToXmlNode(days, root, Nothing)
 
         Dim copy As New GenericProperty(Of List(Of DayOfWeek))(Nothing, "Days", New List(Of DayOfWeek))

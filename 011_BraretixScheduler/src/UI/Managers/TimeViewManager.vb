@@ -221,8 +221,8 @@ Namespace UI.Managers
 
         Public Overrides Function GetExternalItemsStatus(items As PowerList(Of DCAppointment)) As ItemStats
             Dim result As ItemStats = ItemStats.NoError
-            ' An empty list is flagged SpecialDayNoEvent, and the checks below still run and add
-            ' their flags.
+            ' No list is flagged SpecialDayNoEvent alone. An empty list is flagged SpecialDayNoEvent,
+            ' and the checks below still run and add their flags.
             If items Is Nothing Then Return ItemStats.SpecialDayNoEvent
             If items.Count = 0 Then result = ItemStats.SpecialDayNoEvent
 
