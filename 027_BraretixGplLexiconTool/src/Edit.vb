@@ -61,9 +61,7 @@ Public Class Edit
             Dim Extension As String = Me.InputPath
             ' The filter reuses the current file's extension, e.g. "C:\p\a.gfx" gives "gfx" and
             ' the filter "*.gfx". A name without an extension gives the filter "*.*".
-            Extension = Extension.Substring(Extension.LastIndexOfAny(New Char() {"\"c, "/"c}) + 1)
-            Extension = If(Extension.Contains("."), Extension.Substring(Extension.LastIndexOf(".") + 1), "")
-            If Extension.Length = 0 Then Extension = "*"
+            Extension = GetFilterExtension(Extension)
             Dialog.Filter = String.Format("Project Files (*.{0})|*.{0}", Extension)
             ' InitialDirectory is set only for an existing file, so a typed path for a missing
             ' file is ignored.
@@ -83,9 +81,7 @@ Public Class Edit
             Dialog.CreatePrompt = False
             Dim Extension As String = Me.OutputPath
             ' As for the input, a name without an extension gives the filter "*.*".
-            Extension = Extension.Substring(Extension.LastIndexOfAny(New Char() {"\"c, "/"c}) + 1)
-            Extension = If(Extension.Contains("."), Extension.Substring(Extension.LastIndexOf(".") + 1), "")
-            If Extension.Length = 0 Then Extension = "*"
+            Extension = GetFilterExtension(Extension)
             Dialog.Filter = String.Format("Project Files (*.{0})|*.{0}", Extension)
             Dialog.FileName = Me.OutputPath
             If (Not String.IsNullOrEmpty(Me.OutputPath) AndAlso System.IO.File.Exists(Me.OutputPath)) Then
@@ -106,6 +102,17 @@ Public Class Edit
         ' Any change to the output path cancels an earlier overwrite approval.
         OutputFileCanbeOverrided = False
     End Sub
+
+    ''' <summary>
+    ''' The extension of the file name at the end of path, without its dot, or "*" when the name
+    ''' has none.
+    ''' </summary>
+    Private Shared Function GetFilterExtension(ByVal path As String) As String
+        Dim fileName As String = path.Substring(path.LastIndexOfAny(New Char() {"\"c, "/"c}) + 1)
+        Dim extension As String = If(fileName.Contains("."), fileName.Substring(fileName.LastIndexOf(".") + 1), "")
+        If extension.Length = 0 Then extension = "*"
+        Return extension
+    End Function
 
     Private Function CanInputFileBeAccepted() As Boolean
         Return System.IO.File.Exists(Me.InputPath)

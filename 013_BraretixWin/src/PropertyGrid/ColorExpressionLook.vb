@@ -37,17 +37,21 @@ Public Class ColorExpressionLook
         If Not IsNothing(Me.ExpressionProperty) Then
             ' A Nothing value converts to Color.Empty, whose alpha is 0, so only the border shows.
             Dim color As Color = CType(Me.ExpressionProperty.Value, Color)
-            Using previewBrush As New SolidBrush(color), borderPen As New Pen(Me.Grid.GridColor, 1.5F)
-                e.Graphics.FillRectangle(previewBrush, e.PreviewRect)
-                e.Graphics.DrawRectangle(borderPen, e.PreviewRect)
-            End Using
+            DrawPreview(e, color)
         Else
-            Using previewBrush As New SolidBrush(Color.White), borderPen As New Pen(Me.Grid.GridColor, 1.5F)
-                e.Graphics.FillRectangle(previewBrush, e.PreviewRect)
-                e.Graphics.DrawRectangle(borderPen, e.PreviewRect)
-            End Using
+            DrawPreview(e, Color.White)
         End If
 
+    End Sub
+
+    ''' <summary>
+    ''' Fills the preview rectangle with fillColor and outlines it in the grid colour.
+    ''' </summary>
+    Private Sub DrawPreview(ByVal e As DrawPreviewAreaArgs, ByVal fillColor As Color)
+        Using previewBrush As New SolidBrush(fillColor), borderPen As New Pen(Me.Grid.GridColor, 1.5F)
+            e.Graphics.FillRectangle(previewBrush, e.PreviewRect)
+            e.Graphics.DrawRectangle(borderPen, e.PreviewRect)
+        End Using
     End Sub
 
 End Class

@@ -47,8 +47,8 @@ Public Class BooleanExpressionFeel
     Inherits BaseExpressionFeel
 
     Public Sub New(ByVal grid As VisualHint.SmartPropertyGrid.PropertyGrid)
-        ' The base constructor has already created and added a plain BaseExpressionControl.
-        ' Control is then pointed at the list, which is added as well.
+        ' The base constructor has already created and added a plain BaseExpressionControl. It is
+        ' removed and disposed, and Control is pointed at the list, which is added in its place.
         MyBase.New(grid)
         grid.InternalGrid.Controls.Remove(Me.Control)
         Me.Control.Dispose()

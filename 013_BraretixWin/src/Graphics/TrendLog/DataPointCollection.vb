@@ -116,8 +116,11 @@ Public Class DataPointCollection
             insertIndex = GetInsertIndex(item.X, 0, Items.Count - 1) + 1
         End If
         If insertIndex > 0 AndAlso Items(insertIndex - 1).X = item.X Then
-            If Not NoRelationship AndAlso item.Previous IsNot Nothing Then item.Previous.Next = item.Next
-            If Not NoRelationship AndAlso item.Next IsNot Nothing Then item.Next.Previous = item.Previous
+            ' The rejected point is unlinked from the chain SetRelationship put it in.
+            If Not NoRelationship Then
+                If item.Previous IsNot Nothing Then item.Previous.Next = item.Next
+                If item.Next IsNot Nothing Then item.Next.Previous = item.Previous
+            End If
             Return
         End If
         Items.Insert(insertIndex, item)

@@ -210,8 +210,9 @@ Namespace Graphics.TrendLog
                 Return matchedNode
             End If
 
-            ' Among several candidates, the first in document order whose series and axis names
-            ' all occur in the current lists wins.
+            ' The name is compared here rather than in the query, so a name holding a quote still
+            ' matches. Among the candidates with that name, the first in document order whose
+            ' series and axis names all occur in the current lists wins.
             For Each nodeFromQuery As XmlElement In results
                 If nodeFromQuery.HasAttribute("name") AndAlso String.Equals(nodeFromQuery.GetAttribute("name"), If(groupName, String.Empty), StringComparison.Ordinal) AndAlso _
                     (IsNameCompatible(Of SeriesConfig)(nodeFromQuery.SelectNodes("SeriesConfigs/Series"), Me.SeriesConfigs)) AndAlso _
