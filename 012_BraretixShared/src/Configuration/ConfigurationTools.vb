@@ -281,7 +281,8 @@ Namespace Configuration
           ' the user folder did not exist yet.
           CreateWatchers()
         Catch ex As System.Configuration.ConfigurationErrorsException
-          ' Maybe the configuration has changed in the meantime, so simply reload it.
+          ' Maybe the configuration has changed in the meantime, so the cache is dropped and the
+          ' next access reloads it.
           _ApplicationConfiguration = Nothing
           Throw
         Finally

@@ -203,7 +203,6 @@ Namespace FileModification
 
 			Return needXmlSave
 
-
 		End Function
 
 

@@ -51,9 +51,7 @@ Namespace ObjectRead
           If m_StrictResolution <> value Then
             m_StrictResolution = value
             ' These lists were built with the old inherit flag and would no longer match.
-            m_CachedObjectReaderAssociations.Clear()
-            m_CachedObjectReaderTypes.Clear()
-            m_CachedResolvedObjectReaderTypes.Clear()
+            ClearCachedObjectReaders()
           End If
         End SyncLock
       End Set
@@ -174,9 +172,7 @@ Namespace ObjectRead
       SyncLock m_RegisteredObjectReaders
         ' All cached results are dropped, since derived types may inherit this registration; the
         ' next lookup rebuilds them.
-        m_CachedObjectReaderAssociations.Clear()
-        m_CachedObjectReaderTypes.Clear()
-        m_CachedResolvedObjectReaderTypes.Clear()
+        ClearCachedObjectReaders()
         m_RegisteredObjectReaders.Add(New RuntimeTypeAssociation(objectType, readerType))
       End SyncLock
     End Sub
@@ -186,13 +182,20 @@ Namespace ObjectRead
       If readerType Is Nothing Then Throw New ArgumentNullException("readerType", String.Format("{0} argument cannot be null.", "readerType"))
 
       SyncLock m_RegisteredObjectReaders
-        m_CachedObjectReaderAssociations.Clear()
-        m_CachedObjectReaderTypes.Clear()
-        m_CachedResolvedObjectReaderTypes.Clear()
+        ClearCachedObjectReaders()
         ' Returns False when the pair was not registered.
         Return m_RegisteredObjectReaders.Remove(New RuntimeTypeAssociation(objectType, readerType))
       End SyncLock
     End Function
+
+    ''' <summary>
+    ''' Callers hold the lock on m_RegisteredObjectReaders.
+    ''' </summary>
+    Private Sub ClearCachedObjectReaders()
+      m_CachedObjectReaderAssociations.Clear()
+      m_CachedObjectReaderTypes.Clear()
+      m_CachedResolvedObjectReaderTypes.Clear()
+    End Sub
 
     Public Function GetRegisteredObjectReaders(ByVal objectType As Type) As List(Of Type)
       If objectType Is Nothing Then Throw New ArgumentNullException("objectType", String.Format("{0} argument cannot be null.", "objectType"))

@@ -63,9 +63,7 @@ Namespace ObjectWrite
                     If m_StrictResolution <> value Then
                         m_StrictResolution = value
 
-                        m_CachedObjectWriterAssociations.Clear()
-                        m_CachedObjectWriterTypes.Clear()
-                        m_CachedResolvedObjectWriterTypes.Clear()
+                        ClearCachedObjectWriters()
                     End If
                 End SyncLock
             End Set
@@ -228,9 +226,7 @@ Namespace ObjectWrite
             ' types may also resolve through this registration.
             SyncLock m_RegisteredObjectWriters
                 ' Clear the cached object writers if any.
-                m_CachedObjectWriterAssociations.Clear()
-                m_CachedObjectWriterTypes.Clear()
-                m_CachedResolvedObjectWriterTypes.Clear()
+                ClearCachedObjectWriters()
 
                 m_RegisteredObjectWriters.Add(New RuntimeTypeAssociation(objectType, writerType))
             End SyncLock
@@ -252,15 +248,22 @@ Namespace ObjectWrite
 
             SyncLock m_RegisteredObjectWriters
                 ' Clear the cached object writers if any.
-                m_CachedObjectWriterAssociations.Clear()
-                m_CachedObjectWriterTypes.Clear()
-                m_CachedResolvedObjectWriterTypes.Clear()
+                ClearCachedObjectWriters()
 
                 ' The caches are cleared even when no matching registration was found and False is
                 ' returned.
                 Return m_RegisteredObjectWriters.Remove(New RuntimeTypeAssociation(objectType, writerType))
             End SyncLock
         End Function
+
+        ''' <summary>
+        ''' Callers hold the lock on m_RegisteredObjectWriters.
+        ''' </summary>
+        Private Sub ClearCachedObjectWriters()
+            m_CachedObjectWriterAssociations.Clear()
+            m_CachedObjectWriterTypes.Clear()
+            m_CachedResolvedObjectWriterTypes.Clear()
+        End Sub
 
         ''' <summary>
         ''' Gets a registered writer collection for the specified type.

@@ -250,12 +250,7 @@ Namespace Runtime
         Return
       End If
 
-      Dim loggers As ILogger()
-      SyncLock GetType(ErrorManager)
-        loggers = m_Loggers.ToArray()
-      End SyncLock
-
-      For Each logger As ILogger In loggers
+      For Each logger As ILogger In GetLoggersSnapshot()
         ' Only IExceptionLogger instances get errors. With backgroundOnly, only loggers with
         ' IsBackgroundLogger set receive them.
         If Not TypeOf logger Is IExceptionLogger Then
@@ -282,12 +277,7 @@ Namespace Runtime
         Return
       End If
 
-      Dim loggers As ILogger()
-      SyncLock GetType(ErrorManager)
-        loggers = m_Loggers.ToArray()
-      End SyncLock
-
-      For Each logger As ILogger In loggers
+      For Each logger As ILogger In GetLoggersSnapshot()
         If Not TypeOf logger Is IMessageLogger Then
           Continue For
         ElseIf backgroundOnly AndAlso Not logger.IsBackgroundLogger Then
@@ -301,6 +291,16 @@ Namespace Runtime
         End Try
       Next
     End Sub
+
+    ''' <summary>
+    ''' Copies the logger list under the registration lock, so loggers can be called without
+    ''' holding it.
+    ''' </summary>
+    Private Shared Function GetLoggersSnapshot() As ILogger()
+      SyncLock GetType(ErrorManager)
+        Return m_Loggers.ToArray()
+      End SyncLock
+    End Function
 
     Private Shared Function GetLevelFromSeverity(severity As MessageSeverity) As log.LogLevel
       ' Critical maps to Fatal, Important maps to Warn, and any other severity maps to Info.

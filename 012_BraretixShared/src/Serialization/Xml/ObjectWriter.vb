@@ -161,16 +161,15 @@ Namespace Serialization.Xml
         Public Function MakeUniqueOuterEntryName(name As String) As String
             ' Adds a counter before the extension until the name is unused, for example "img.png"
             ' becomes "img_1.png", then "img_2.png".
+            Dim baseName As String = name
             If IO.Path.HasExtension(name) Then
                 Dim ext As String = IO.Path.GetExtension(name)
-                Dim baseName As String = name
                 Dim idx As Int32
                 While XmlSerializationTools.ExistsOuterEntry(name, OuterEntries)
                     idx += 1
                     name = IO.Path.Combine(IO.Path.GetDirectoryName(baseName), IO.Path.GetFileNameWithoutExtension(baseName) & "_" & idx & ext)
                 End While
             Else
-                Dim baseName As String = name
                 Dim idx As Int32
                 While XmlSerializationTools.ExistsOuterEntry(name, OuterEntries)
                     idx += 1
