@@ -27,7 +27,7 @@ Namespace Encryption
 
         Public ReadOnly Property InitialHash() As Long
             Get
-                Return System.BitConverter.ToInt64(System.BitConverter.GetBytes(m_InitialHash), 0)
+                Return BitConverter.ToInt64(BitConverter.GetBytes(m_InitialHash), 0)
             End Get
         End Property
 
@@ -51,7 +51,7 @@ Namespace Encryption
 
         Public ReadOnly Property XorOut() As Long
             Get
-                Return System.BitConverter.ToInt64(System.BitConverter.GetBytes(m_XorOut), 0)
+                Return BitConverter.ToInt64(BitConverter.GetBytes(m_XorOut), 0)
             End Get
         End Property
 
