@@ -32,6 +32,8 @@ Public Class CodeLibrarySnippetTests
             Application.DoEvents()
 
             Dim name = "PumpControl" & Guid.NewGuid().ToString("N").Substring(0, 6)
+            ' A name of its own: the user library, in HOME, may already hold a "Pumps" folder.
+            Dim folderName = "Pumps" & Guid.NewGuid().ToString("N").Substring(0, 6)
             Dim folder As CodeLibraryNode = Nothing
             ' The save dialog is modal: a folder is made and chosen in its library tree, the name typed, OK clicked.
             Dim timer As New Timer With {.Interval = 100}
@@ -43,8 +45,8 @@ Public Class CodeLibrarySnippetTests
                     Dim libraries = CType(dialog.Controls.Find("clmMain", True).Single(), CodeLibraryManager)
                     Dim tree = CType(libraries.Controls.Find("treeView", True).Single(), Infragistics.Win.UltraWinTree.UltraTree)
                     Dim userLibrary = CType(tree.Nodes(0).Tag, CodeLibraryNode)
-                    libraries.AddFolder("Pumps", userLibrary, True)
-                    folder = userLibrary.Nodes("Pumps")
+                    libraries.AddFolder(folderName, userLibrary, True)
+                    folder = userLibrary.Nodes(folderName)
                     dialog.Controls.Find("txtName", True).Single().Text = name
                     CType(dialog.Controls.Find("btnOK", True).Single(), Button).PerformClick()
                 End Sub
