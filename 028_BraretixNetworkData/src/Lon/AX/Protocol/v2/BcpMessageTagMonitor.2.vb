@@ -11,6 +11,7 @@ Namespace Lon.AX.Protocol.v2
 
 #Region "Members"
         Private WithEvents m_Timer As New Timers.Timer
+        Private m_Polling As Integer
 #End Region
 
 #Region "Properties"
@@ -107,10 +108,14 @@ Namespace Lon.AX.Protocol.v2
         End Function
 
         ''' <summary>
-        ''' Runs on a thread-pool thread. With AutoReset on, a poll slower than the interval can
-        ''' overlap the next one.
+        ''' Runs on a thread-pool thread. A tick that arrives while the previous poll is still
+        ''' running is skipped.
         ''' </summary>
         Private Sub m_Timer_Elapsed(sender As Object, e As ElapsedEventArgs) Handles m_Timer.Elapsed
+            If System.Threading.Interlocked.CompareExchange(m_Polling, 1, 0) <> 0 Then
+                Return
+            End If
+            Try
             Dim storedMessages As New MessageGetStoredMsgs
             Try
                 storedMessages = GetStoredMessages()
@@ -132,6 +137,9 @@ Namespace Lon.AX.Protocol.v2
                     End If
                 Next
             End If
+            Finally
+                System.Threading.Interlocked.Exchange(m_Polling, 0)
+            End Try
         End Sub
 
 #End Region
