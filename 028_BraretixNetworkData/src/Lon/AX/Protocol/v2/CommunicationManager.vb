@@ -419,7 +419,12 @@ Namespace Lon.AX.Protocol.v2
         Private Sub OpenConnection(ByVal serverEndPoint As System.Net.IPEndPoint, ByVal username As String, ByVal password As String) Implements IAXCommunicationLayer.OpenConnection
             If Connected Then Return
 
-            Connect(serverEndPoint, username, password)
+            Try
+                Connect(serverEndPoint, username, password)
+            Catch
+                Disconnect()
+                Throw
+            End Try
             Me.m_ServerEndPoint = serverEndPoint
 
             InitializeServerSession()
@@ -568,15 +573,17 @@ Namespace Lon.AX.Protocol.v2
                 'Check if the current CP is the same as the last CP analyzed.
                 If lastCpName = singleCPRefresh.FormatName And lastCpParentType = singleCPRefresh.ParentType And lastParentIndex = singleCPRefresh.Select Then
                     elementIndex += 1
+                    If cp IsNot Nothing Then DirectCast(cp.Elements(elementIndex), AXConfigurationPropertyElement).FastSetRawValue(singleCPRefresh.RawValue)
                 Else
 
                     elementIndex = 0
+                    cp = Nothing
 
                     Select Case singleCPRefresh.ParentType
 
                         Case ConfigurationPropertyParentType.LonMarkObject
                             'Configuration property of a LonMarkObject
-                            If device.LonMarkObjects.Count >= singleCPRefresh.Select Then
+                            If device.LonMarkObjects.Count > singleCPRefresh.Select Then
                                 Dim lmObject As AXLonMarkObject = DirectCast(device.LonMarkObjects.Item(singleCPRefresh.Select), AXLonMarkObject)
                                 cp = DirectCast(lmObject.ConfigurationProperties(singleCPRefresh.FormatName), AXConfigurationProperty)
                             Else
