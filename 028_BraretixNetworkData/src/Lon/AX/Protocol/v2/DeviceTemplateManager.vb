@@ -69,7 +69,7 @@ Namespace Lon.AX.Protocol.v2
                     ' THE BCS Browser should write the LMF to the disk before using it in the foreign device wizard
                     ' AND the Functional Blocks editor.
                     ' ==========================================================================================
-                    Me.ReadLonMarkObjectsFromServer(Nothing, m_DeviceInformation.NumberOfLonMarkObjects)
+                    m_DeviceInformation.LonMarkObjects.AddRange(Me.ReadLonMarkObjectsFromServer(Nothing, m_DeviceInformation.NumberOfLonMarkObjects))
                     ' The save must happen inside the Using block, because the stream is disposed
                     ' when the block ends.
                     Me.SaveTemplateToDisk(fileName)
@@ -165,7 +165,7 @@ Namespace Lon.AX.Protocol.v2
             Dim decoder As New MessageDecoder
 
             ' THIS MUST BE ADJUSTED FOR EACH DEVICE
-            Dim majorProtocolVersionNumber As Integer = bytes(6)
+            Dim majorProtocolVersionNumber As Integer = If(bytes.Length > 6, CInt(bytes(6)), 0)
             While currentByteIndex < bytes.Length
                 ' Read the lmo size
                 Dim lmoSize As Integer = BinaryConverter.ToInt32(bytes, currentByteIndex, If(BitConverter.IsLittleEndian, Endianness.LittleEndian, Endianness.BigEndian))
