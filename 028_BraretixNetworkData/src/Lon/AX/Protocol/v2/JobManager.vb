@@ -21,6 +21,8 @@ Public Class JobManager
 
     Private m_Timeout As Boolean
 
+    Private ReadOnly m_SyncRoot As New Object
+
 #End Region ' Fields
 
 #Region " Properties "
@@ -70,20 +72,28 @@ Public Class JobManager
 #Region " Methods "
 
     Public Function GetJobState() As AxJobState
-        Me.m_PollTimer.Enabled = True
-        Me.m_TimeoutTimer.Enabled = True
+        SyncLock Me.m_SyncRoot
+            Me.m_Timeout = False
+            Me.m_PollTimer.Enabled = True
+            Me.m_TimeoutTimer.Enabled = True
+        End SyncLock
 
-        While Not Me.IsComplete Or Me.IsNotFound
+        While Not (Me.IsComplete Or Me.IsNotFound)
             Thread.Sleep(Me.m_PollInterval \ 2)
-            If Me.m_Timeout Then
-                Me.m_JobState = AxJobState.Timeout
-                Me.m_Timeout = False
-                Exit While
-            End If
+            SyncLock Me.m_SyncRoot
+                If Me.m_Timeout Then
+                    Me.m_JobState = AxJobState.Timeout
+                    Me.m_Timeout = False
+                    Exit While
+                End If
+            End SyncLock
         End While
 
-        Me.m_PollTimer.Enabled = False
-        Me.m_TimeoutTimer.Enabled = False
+        SyncLock Me.m_SyncRoot
+            Me.m_PollTimer.Enabled = False
+            Me.m_TimeoutTimer.Enabled = False
+            Me.m_Timeout = False
+        End SyncLock
 
         Return Me.m_JobState
     End Function
@@ -96,17 +106,23 @@ Public Class JobManager
         Dim getJobState As New MessageGetJobState
         messageDecoder.Decode(getJobState, getJobStateTransaction.ReceivedData.Data)
 
-        Me.m_JobState = CType(getJobState.JobState, AxJobState)
+        SyncLock Me.m_SyncRoot
+            If Me.m_PollTimer.Enabled Then Me.m_JobState = CType(getJobState.JobState, AxJobState)
+        End SyncLock
     End Sub
 
     Private Function IsComplete() As Boolean
-        Return Me.m_JobState = AxJobState.Canceled Or _
-               Me.m_JobState = AxJobState.Failed Or _
-               Me.m_JobState = AxJobState.Success
+        SyncLock Me.m_SyncRoot
+            Return Me.m_JobState = AxJobState.Canceled Or _
+                   Me.m_JobState = AxJobState.Failed Or _
+                   Me.m_JobState = AxJobState.Success
+        End SyncLock
     End Function
 
     Private Function IsNotFound() As Boolean
-        Return Me.m_JobState = AxJobState.NotFound
+        SyncLock Me.m_SyncRoot
+            Return Me.m_JobState = AxJobState.NotFound
+        End SyncLock
     End Function
 
 #End Region ' Methods
@@ -114,11 +130,13 @@ Public Class JobManager
 #Region " Event Handlers "
 
     Private Sub m_PollTimer_Elapsed(ByVal sender As Object, ByVal e As ElapsedEventArgs) Handles m_PollTimer.Elapsed
-        Me.GetJobStateFromServer()
+        If Me.m_PollTimer.Enabled Then Me.GetJobStateFromServer()
     End Sub
 
     Private Sub m_TimeoutTimer_Elapsed(ByVal sender As Object, ByVal e As ElapsedEventArgs) Handles m_TimeoutTimer.Elapsed
-        Me.m_Timeout = True
+        SyncLock Me.m_SyncRoot
+            If Me.m_TimeoutTimer.Enabled Then Me.m_Timeout = True
+        End SyncLock
     End Sub
 
 #End Region ' Event Handlers
