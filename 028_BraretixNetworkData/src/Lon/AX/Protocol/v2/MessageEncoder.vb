@@ -118,6 +118,8 @@ Namespace Lon.AX.Protocol.v2
                     member.SetValue(m_ObjectToEncode, CType(memberValue, ICollection).Count)
                 ElseIf TypeOf (memberValue) Is String Then
                     member.SetValue(m_ObjectToEncode, CStr(memberValue).Length)
+                ElseIf memberValue Is Nothing Then
+                    member.SetValue(m_ObjectToEncode, 0)
                 End If
 
             End If
@@ -142,6 +144,8 @@ Namespace Lon.AX.Protocol.v2
                     member.SetValue(m_ObjectToEncode, CType(memberValue, ICollection).Count)
                 ElseIf TypeOf (memberValue) Is String Then
                     member.SetValue(m_ObjectToEncode, CStr(memberValue).Length)
+                ElseIf memberValue Is Nothing Then
+                    member.SetValue(m_ObjectToEncode, 0)
                 End If
 
             End If
