@@ -20,21 +20,21 @@ Public Class TemplateLmoInfo
   <Decodable(3, Nothing, TransactionDataType.Short)>
   Public NumberOfConfigurationProperties As Integer
 
-  <DecodableCollection(3, "NumberOfConfigurationProperties", GetType(TemplateCpInfo))>
+  <DecodableCollection(4, "NumberOfConfigurationProperties", GetType(TemplateCpInfo))>
   Public ConfigurationProperties As List(Of TemplateCpInfo)
 
 
-  <Decodable(4, Nothing, TransactionDataType.Short)>
+  <Decodable(5, Nothing, TransactionDataType.Short)>
   Public NumberOfNcis As Integer
 
-  <DecodableCollection(5, "NumberOfNcis", GetType(TemplateNciInfo))>
+  <DecodableCollection(6, "NumberOfNcis", GetType(TemplateNciInfo))>
   Public Ncis As List(Of TemplateNciInfo)
 
 
-  <Decodable(6, Nothing, TransactionDataType.Short)>
+  <Decodable(7, Nothing, TransactionDataType.Short)>
   Public NumberOfNetworkVariables As Integer
 
-  <DecodableCollection(7, "NumberOfNetworkVariables", GetType(TemplateNvInfo))>
+  <DecodableCollection(8, "NumberOfNetworkVariables", GetType(TemplateNvInfo))>
   Public NetworkVariables As List(Of TemplateNvInfo)
 
   ''' <summary>
