@@ -30,6 +30,7 @@ Public Class FieldBusTransactionException
 
     Protected Sub New(ByVal info As System.Runtime.Serialization.SerializationInfo, ByVal context As System.Runtime.Serialization.StreamingContext)
         MyBase.New(info, context)
+        Me.m_ErrorCode = CType(info.GetValue("FieldBusTransactionException.ErrorCode", GetType(FieldBusResponseCode)), FieldBusResponseCode)
     End Sub
 
     Public Sub New(ByVal message As String, ByVal errorCode As FieldBusResponseCode)
@@ -49,6 +50,11 @@ Public Class FieldBusTransactionException
     End Sub
 
 #End Region 'Constructors
+
+    Public Overrides Sub GetObjectData(ByVal info As System.Runtime.Serialization.SerializationInfo, ByVal context As System.Runtime.Serialization.StreamingContext)
+        MyBase.GetObjectData(info, context)
+        info.AddValue("FieldBusTransactionException.ErrorCode", Me.m_ErrorCode, GetType(FieldBusResponseCode))
+    End Sub
 
 End Class
 End Namespace
