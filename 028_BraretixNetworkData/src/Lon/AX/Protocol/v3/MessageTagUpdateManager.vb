@@ -90,6 +90,9 @@ Namespace Lon.AX.Protocol.v3
             Dim messageTagUpdateEvent As MessageTagUpdateEvent = DirectCast(message, MessageTagUpdateEvent)
 
             For i As Integer = 0 To messageTagUpdateEvent.MessageCode.Count - 1
+                If m_FilterMessages AndAlso Not m_MessageCodesFilter.Contains(messageTagUpdateEvent.MessageCode(i)) Then
+                    Continue For
+                End If
                 Dim messageTagUpdateReceivedEventArgs As MessageTagUpdateReceivedEventArgs = New MessageTagUpdateReceivedEventArgs(Nothing, messageTagUpdateEvent.MessageData(i), messageTagUpdateEvent.MessageCode(i))
                 OnMessageTagUpdateReceived(messageTagUpdateReceivedEventArgs)
             Next
