@@ -168,8 +168,8 @@ Namespace Lon
             Dim rootFieldWasMissing As Boolean = Not RootFieldCreated
 
             ' Set the size of the node to the size of the server type.
-            If (TypeOf m_RootField Is UnknownTreeNode) Then
-                DirectCast(m_RootField, UnknownTreeNode).SetSize(serverValue.Length)
+            If (TypeOf RootFieldNode Is UnknownTreeNode) Then
+                DirectCast(RootFieldNode, UnknownTreeNode).SetSize(serverValue.Length)
             End If
 
             ' Set the value
