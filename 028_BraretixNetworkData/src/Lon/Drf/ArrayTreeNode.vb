@@ -119,6 +119,7 @@ Namespace Lon.Drf
                     element.AssignValueLeaf(String.Empty)
                 End If
             Next
+            currentFieldIndex += 1
             EndValueUpdate()
 
             If isTransactionOwner Then
