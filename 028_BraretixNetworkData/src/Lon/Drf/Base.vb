@@ -274,8 +274,8 @@ Public Class RawValueHolder
     End Sub
 
     ''' <summary>
-    ''' When leftPadded, the value is right-aligned: the rightmost bytes are kept, and any added
-    ''' leading bytes copy the sign of the first copied byte. For example, {&amp;H80, &amp;H01} at
+    ''' When leftPadded, the value is right-aligned: the rightmost bytes are kept, and when signed any added
+    ''' leading bytes copy the sign of the first copied byte, else they are zero. For example, signed {&amp;H80, &amp;H01} at
     ''' size 4 becomes {&amp;HFF, &amp;HFF, &amp;H80, &amp;H01}, and {1, 2, 3} at size 2 becomes {2,
     ''' 3}. Otherwise the bytes are left-aligned and zero-padded or truncated at the end. Size 0
     ''' returns an empty array.
@@ -296,7 +296,7 @@ Public Class RawValueHolder
 
         If leftPadded AndAlso bytesToCopy > 0 Then
             For i As Integer = 0 To destinationIndex - 1
-                If rawValue(sourceIndex) >> 7 = 1 Then
+                If signed AndAlso rawValue(sourceIndex) >> 7 = 1 Then
                     newRawValue(i) = &HFF
                 Else
                     newRawValue(i) = 0
