@@ -204,6 +204,7 @@ Namespace Lon.Drf
                 value = Convert.ToInt32(value)
             End If
             Dim v As Integer = ApplyReverseScaleToValue(value)
+            If Signed AndAlso v < 0 Then v = v And ((1 << m_BitSize) - 1)
             bits(0) = CByte(v)
             Return bits
         End Function
