@@ -50,11 +50,9 @@ Namespace Lon.Drf
         Public Shared Sub ReadDefinitionFromFile(filename As String)
             Dim xmlString As String
             Using fs As Stream = File.OpenRead(filename)
-                Dim buffer(fs.Length - 1) As Byte
-                fs.Read(buffer, 0, buffer.Length)
-                ' Decoded as ASCII, so the definition must be plain ASCII; any other byte becomes
-                ' "?".
-                xmlString = Encoding.ASCII.GetString(buffer)
+                Using reader As New StreamReader(fs, Encoding.UTF8, True)
+                    xmlString = reader.ReadToEnd()
+                End Using
             End Using
 
             ReadDefinitionFromXmlString(xmlString)
@@ -70,9 +68,9 @@ Namespace Lon.Drf
         Public Shared Sub ReadDefinitionFromResource(asm As Assembly, resourceName As String)
             Dim xmlString As String
             Using fs As Stream = asm.GetManifestResourceStream(resourceName)
-                Dim buffer(fs.Length - 1) As Byte
-                fs.Read(buffer, 0, buffer.Length)
-                xmlString = Encoding.ASCII.GetString(buffer)
+                Using reader As New StreamReader(fs, Encoding.UTF8, True)
+                    xmlString = reader.ReadToEnd()
+                End Using
             End Using
 
             ReadDefinitionFromXmlString(xmlString)
