@@ -18,6 +18,8 @@ Public NotInheritable Class DrfManager
     ''' </summary>
     Private Shared _Instance As DrfManager
 
+    Private Shared ReadOnly m_InstanceLock As New Object
+
 #Region "Options"
 
     Private Shared m_Options As New DrfOptions
@@ -50,8 +52,10 @@ Public NotInheritable Class DrfManager
 
     Private Shared ReadOnly Property Instance As DrfManager
         Get
-            If _Instance Is Nothing Then _Instance = New DrfManager
-            Return _Instance
+            SyncLock m_InstanceLock
+                If _Instance Is Nothing Then _Instance = New DrfManager
+                Return _Instance
+            End SyncLock
         End Get
     End Property
 
