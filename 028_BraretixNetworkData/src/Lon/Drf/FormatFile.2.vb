@@ -395,9 +395,11 @@ Public Class UnknownTreeNode
             If i >= rawValue.Length - 1 Then Exit For
         Next
 
+        Dim oldValue = Me.Value
+
         RawValueHolder.WriteBytes(rawValue, 0, 0, rawValue.Length)
 
-        OnValueChanged(New Braretix.Shared.Properties.PropertyValueChangedEventArgs(Me, Me.Value, Me.Value))
+        OnValueChanged(New Braretix.Shared.Properties.PropertyValueChangedEventArgs(Me, oldValue, Me.Value))
     End Sub
 
 #End Region
