@@ -61,26 +61,28 @@ Namespace Lon.Drf
                 Throw
             End Try
 
-            ' Then retrieve the tree type
             Try
-                ' The scan must run before GetNextNode, which reads the tree through the same
-                ' pointer.
-                m_TreeManager.ScanTypeTree(m_TypeTreePtr, rootType, unused1)
-            Catch ex As Exception
-                ErrorManager.LogErrorBackgroundOnly(ex)
-                Throw
-            End Try
+                ' Then retrieve the tree type
+                Try
+                    ' The scan must run before GetNextNode, which reads the tree through the same
+                    ' pointer.
+                    m_TreeManager.ScanTypeTree(m_TypeTreePtr, rootType, unused1)
+                Catch ex As Exception
+                    ErrorManager.LogErrorBackgroundOnly(ex)
+                    Throw
+                End Try
 
-            ' Nothing as parent makes this the root. The recursion reads the whole tree before the
-            ' handle is freed below.
-            rootNode = GetNextNode(Nothing, unused0)
-
-            ' Release the reference to this type.
-            Try
-                ' Freed only after the recursive read has finished, because every child node is
-                ' read through this pointer.
-                m_TreeManager.FreeTypeTree(m_TypeTreePtr)
-            Catch ex As Exception
+                ' Nothing as parent makes this the root. The recursion reads the whole tree before the
+                ' handle is freed below.
+                rootNode = GetNextNode(Nothing, unused0)
+            Finally
+                ' Release the reference to this type.
+                Try
+                    ' Freed only after the recursive read has finished, because every child node is
+                    ' read through this pointer.
+                    m_TreeManager.FreeTypeTree(m_TypeTreePtr)
+                Catch ex As Exception
+                End Try
             End Try
 
             ' The root is Nothing when the first node's name ends with "~" or its type is not one
