@@ -158,8 +158,9 @@ Namespace Lon.Drf
 
 
         Private Sub SetDrfInfo()
-            ' Any failure in the lookup is swallowed without logging. The variable keeps whatever
-            ' Format and Length were already set, and IsChangeableType stays False.
+            ' Any failure in the lookup is logged in the background, so the constructor does not
+            ' fail here. The variable keeps whatever Format and Length were already set, and
+            ' IsChangeableType stays False.
             Try
                 ' Only a type index of exactly zero marks a changeable type. Format then stays
                 ' Nothing, and Length and MaxLength stay zero. A negative index still goes on to a
@@ -176,6 +177,7 @@ Namespace Lon.Drf
                     m_Length = m_Format.TypeRootNode.NodeInfo.Size
                 End If
             Catch ex As Exception
+                ErrorManager.LogErrorBackgroundOnly(ex)
             End Try
         End Sub
 
