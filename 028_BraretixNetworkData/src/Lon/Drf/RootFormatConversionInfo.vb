@@ -149,7 +149,9 @@ Namespace Lon.Drf
                 ' uses the current culture. Without the swap, "0.1" would misparse under a culture
                 ' that uses ",".
                 multiplierString = multiplierString.Replace(".", System.Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator)
-                Double.TryParse(multiplierString, multiplierValue)
+                If Not Double.TryParse(multiplierString, multiplierValue) Then
+                    multiplierValue = 1R
+                End If
                 ' The exponent defaults to 0, which leaves the multiplier unchanged. For example,
                 ' "2.5" with exponent -1 gives 0.25.
                 multiplierValue *= CDbl(Math.Pow(10, exponent))
