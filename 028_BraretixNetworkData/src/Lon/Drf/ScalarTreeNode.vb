@@ -436,7 +436,7 @@ Namespace Lon.Drf
                 If (TypeOf value Is String) AndAlso [String].IsNullOrEmpty(CStr(value)) Then
                     value = CInt(AbsoluteMinimum)
                 ElseIf TypeOf value Is String Then
-                    value = Convert.ToByte(Convert.ToChar(CInt(value)))
+                    value = Convert.ToByte(Convert.ToChar(value))
                 Else
                     value = Convert.ToByte(value)
                 End If
@@ -513,7 +513,7 @@ Namespace Lon.Drf
             Get
                 ' With units, the converted Value is formatted by the unit. Without units, it is
                 ' plain text.
-                If Me.Units IsNot Nothing Then
+                If Me.Units IsNot Nothing AndAlso Not (TypeOf Me.Value Is String OrElse TypeOf Me.Value Is Char) Then
                     Return Me.Units.FormatValue(CDbl(Me.Value))
                 End If
                 Return Me.GetValue().ToString()
