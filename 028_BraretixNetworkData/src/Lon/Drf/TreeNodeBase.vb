@@ -586,16 +586,19 @@ Namespace Lon.Drf
             If (isTransactionOwner) Then m_RawValue.StartTransaction()
 
             BeginValueUpdate()
-            For Each node As TreeNodeBase In m_Nodes
-                If (currentFieldIndex >= fields.Length) Then Exit For
-                If node.HasChildren Then
-                    node.AssignValue(fields, currentFieldIndex, False)
-                Else
-                    node.AssignValueLeaf(fields(currentFieldIndex))
-                    currentFieldIndex += 1
-                End If
-            Next
-            EndValueUpdate()
+            Try
+                For Each node As TreeNodeBase In m_Nodes
+                    If (currentFieldIndex >= fields.Length) Then Exit For
+                    If node.HasChildren Then
+                        node.AssignValue(fields, currentFieldIndex, False)
+                    Else
+                        node.AssignValueLeaf(fields(currentFieldIndex))
+                        currentFieldIndex += 1
+                    End If
+                Next
+            Finally
+                EndValueUpdate()
+            End Try
 
             ' Save all nodes under this one together
             If isTransactionOwner Then Me.RawValueHolder.CommitTransaction()
