@@ -109,7 +109,7 @@ Namespace Lon.Lns
         ' ResetFormat replace it.
         If m_Format Is Nothing Then
           Try
-            m_Format = New TypeFormatInfo(Me.m_LnsConfigurationProperty.FormatName, Me.TypeScope, Me.Device.ProgramId)
+            m_Format = New TypeFormatInfo(Me.m_LnsConfigurationProperty.FormatName, CType(Me.m_LnsConfigurationProperty.Mode, FileScope), Me.Device.ProgramId)
           Catch ex As Exception
             ErrorManager.LogErrorBackgroundOnly(ex, "The CP " & Path & " caused an exception when creating the format. The error was: ")
             Throw
@@ -185,7 +185,7 @@ Namespace Lon.Lns
     Public Overrides ReadOnly Property TypeIndex() As Integer
       Get
         ' Inherited types report the owner's type index instead of the LNS value.
-        If TypeInherited AndAlso Format IsNot Nothing Then
+        If TypeInherited AndAlso Format IsNot Nothing AndAlso Format.TypeRootNode IsNot Nothing Then
           Return Format.TypeRootNode.NodeInfo.TypeIndex
         End If
         Try
@@ -200,7 +200,7 @@ Namespace Lon.Lns
     Public Overrides ReadOnly Property TypeScope() As FileScope
       Get
         ' Inherited types report the scope of the owner's type file instead of the LNS mode.
-        If TypeInherited AndAlso Format IsNot Nothing Then
+        If TypeInherited AndAlso Format IsNot Nothing AndAlso Format.TypeRootNode IsNot Nothing Then
           Return Format.TypeRootNode.NodeInfo.TypeFile.Scope
         End If
         Try
@@ -336,7 +336,7 @@ Namespace Lon.Lns
       ' applied and written to LNS.
       If TypeInherited AndAlso TypeOf Owner Is INetworkVariable Then
         Dim nv As INetworkVariable = CType(Owner, INetworkVariable)
-        If Format.Type <> nv.Format.Type Then
+        If m_Format.Type <> nv.Format.Type Then
           ChangeFormat(nv.Format, True)
         End If
       End If
