@@ -68,7 +68,7 @@ Namespace Lon.Lns
 
                 If m_Format Is Nothing Then
                     Try
-                        m_Format = New TypeFormatInfo(m_LnsConfigurationProperty.FormatName, TypeScope, Device.ProgramId)
+                        m_Format = New TypeFormatInfo(m_LnsConfigurationProperty.FormatName, CType(m_LnsConfigurationProperty.Mode, FileScope), Device.ProgramId)
                     Catch ex As Exception
                         ErrorManager.LogErrorBackgroundOnly(ex, "The CP " & Path & " caused an exception when creating the format. The error was: ")
                         Throw
@@ -289,7 +289,7 @@ Namespace Lon.Lns
             ' sizes against Length and resets the elements built above.
             If TypeInherited AndAlso TypeOf Owner Is NetworkVariable Then
                 Dim netvar As NetworkVariable = CType(Owner, NetworkVariable)
-                If Format.Type <> netvar.Format.Type Then
+                If m_Format.Type <> netvar.Format.Type Then
                     ChangeFormat(netvar.Format, True)
                 End If
             End If
