@@ -131,8 +131,7 @@ Namespace Lon.Lns
             Dim bytes() As Byte = {}
             Dim someBytes() As Byte
 
-            ' Unlike Value2 and Value3, a failure reading Value1 is not caught here and ends the
-            ' load.
+            ' A failure reading any of the slots ends the load.
             someBytes = Me.Value1
             If Not someBytes Is Nothing Then
                 ReDim Preserve bytes(bytes.Length + someBytes.Length - 1)
@@ -142,6 +141,7 @@ Namespace Lon.Lns
             Try
                 someBytes = Me.Value2
             Catch some As Exception
+                Throw
             End Try
             If Not someBytes Is Nothing Then
                 ReDim Preserve bytes(bytes.Length + someBytes.Length - 1)
@@ -151,6 +151,7 @@ Namespace Lon.Lns
             Try
                 someBytes = Me.Value3
             Catch some As Exception
+                Throw
             End Try
             If Not someBytes Is Nothing Then
                 ReDim Preserve bytes(bytes.Length + someBytes.Length - 1)
