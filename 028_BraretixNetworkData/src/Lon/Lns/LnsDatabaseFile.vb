@@ -159,6 +159,7 @@ Namespace Lon.Lns
             Try
                 value = Value2
             Catch ex As Exception
+                Throw
             End Try
             If value IsNot Nothing Then
                 ReDim Preserve result(result.Length + value.Length - 1)
@@ -168,6 +169,7 @@ Namespace Lon.Lns
             Try
                 value = Value3
             Catch ex As Exception
+                Throw
             End Try
             If value IsNot Nothing Then
                 ReDim Preserve result(result.Length + value.Length - 1)
