@@ -131,6 +131,9 @@ Namespace Lon.Lns
                 m_NetworkVariables = New GenericNetworkObjectCollection(Of NetworkVariable)(Me, "Network Variables", nvLoader)
                 Me.SubObjects.Add(m_NetworkVariables)
 
+                Dim extLoader As New LnsEntityCollectionLoader(m_LnsDeviceTemplate, "Extensions", GetType(LnsDatabaseFile))
+                m_Extensions = New GenericNetworkObjectCollection(Of DatabaseFile)(Me, "Extensions", extLoader)
+
             Catch ex As Exception
                 ErrorManager.LogErrorBackgroundOnly(ex)
                 Throw
