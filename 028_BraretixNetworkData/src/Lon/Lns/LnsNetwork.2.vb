@@ -193,10 +193,9 @@ Public Class LnsNetwork
 
     Public Custom Event ManagementModeChanged As EventHandler
         AddHandler(ByVal value As EventHandler)
-            m_ManagementModeChangedHandlers.Add(value)
             ' The system event is started on the first subscription and ended when the last one is
             ' removed. The first subscription calls into the system, so the network must be open.
-            If m_ManagementModeChangedHandlers.Count = 1 Then
+            If m_ManagementModeChangedHandlers.Count = 0 Then
                 Try
                     m_LnsSystem.BeginSystemMgmtModeChangeEvent()
                 Catch ex As COMException
@@ -204,6 +203,7 @@ Public Class LnsNetwork
                     Throw
                 End Try
             End If
+            m_ManagementModeChangedHandlers.Add(value)
         End AddHandler
         RemoveHandler(ByVal value As EventHandler)
             m_ManagementModeChangedHandlers.Remove(value)
