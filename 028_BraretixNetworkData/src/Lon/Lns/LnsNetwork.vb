@@ -457,8 +457,11 @@ Namespace Lon.Lns
                 ' This is to ensure that we unregister all the objects.
                 m_SessionMonitorSet = Nothing
 
-                m_LnsSystem.Close()
-                m_LnsNetwork.Close()
+                Try
+                    m_LnsSystem.Close()
+                Finally
+                    m_LnsNetwork.Close()
+                End Try
             Catch ex As Exception
                 ErrorManager.LogErrorBackgroundOnly(ex)
             End Try
