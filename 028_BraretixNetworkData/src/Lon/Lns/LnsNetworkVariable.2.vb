@@ -395,10 +395,12 @@ Namespace Lon.Lns
                 message.Data = New Byte() {255, CType(((m_LnsNetworkVariable.Index >> 8) And &HFF), Byte), CType(m_LnsNetworkVariable.Index And &HFF, Byte)}
             End If
             Dim output As ExplicitMessage = Device.SendMessage(message)
-            ' For host-based devices only bytes 2 and 3 of the reply are returned. Other devices
+            ' For host-based devices the reply data from byte 2 onward is returned. Other devices
             ' get the whole reply data.
             If (isHostBased) Then
-                Return New Byte() {output.Data(2), output.Data(3)}
+                Dim result As Byte() = New Byte(output.Data.Length - 3) {}
+                Array.Copy(output.Data, 2, result, 0, output.Data.Length - 2)
+                Return result
             Else
                 Return output.Data
             End If
