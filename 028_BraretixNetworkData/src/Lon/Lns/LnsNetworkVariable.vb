@@ -305,13 +305,14 @@ Namespace Lon.Lns
 			' Send the message
 			Dim msgResult As ExplicitMessage = Device.SendMessage(msg)
 
-			' A host-based reply holds old and new values. Only bytes 2 and 3 are kept, so this
-			' path always returns exactly two bytes.
+			' A host-based reply holds two bytes before the value. The value is returned from
+			' byte 2 on, at its full length.
 			If isHostBased Then
 				' In the network variable value response
-				' The old value is in the first two bytes and the new value is in the other two bytes
-				' We take the new value
-				Return New Byte() {msgResult.Data(2), msgResult.Data(3)}
+				' The value follows the first two bytes
+				Dim newValue(msgResult.Data.Length - 3) As Byte
+				Array.Copy(msgResult.Data, 2, newValue, 0, newValue.Length)
+				Return newValue
 			Else
 				Return msgResult.Data
 			End If
