@@ -252,11 +252,12 @@ Namespace Lon.Lns
             Dim transactionStarted As Boolean
 
             ' Without an Entity there is no network to hold a transaction, so none is started.
-            transactionStarted = Me.WithTransaction AndAlso Me.Entity IsNot Nothing
+            Dim useTransaction As Boolean = Me.WithTransaction AndAlso Me.Entity IsNot Nothing
 
             Try
-                If transactionStarted Then
+                If useTransaction Then
                     DirectCast(Entity.Network, LnsNetwork).StartTransaction()
+                    transactionStarted = True
                 End If
 
 
@@ -383,11 +384,12 @@ Namespace Lon.Lns
             Dim transactionStarted As Boolean
             Dim currentProperty As ObjectProperty
 
-            transactionStarted = Me.WithTransaction AndAlso Me.Entity IsNot Nothing
+            Dim useTransaction As Boolean = Me.WithTransaction AndAlso Me.Entity IsNot Nothing
 
             Try
-                If transactionStarted Then
+                If useTransaction Then
                     DirectCast(Entity.Network, LnsNetwork).StartTransaction()
+                    transactionStarted = True
                 End If
 
                 Try
