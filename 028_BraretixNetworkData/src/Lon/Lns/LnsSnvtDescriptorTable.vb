@@ -378,11 +378,11 @@ Namespace Lon.Lns
 
                 For Each index As Byte In writepositions
                     Dim startByte As Integer = index - startIndex
-                    ' The run is flushed when it already holds 6 entries or the index is not
-                    ' adjacent. For example, with indexes 4, 5, 7, at 7 startByte is 3 and
+                    ' The run is flushed when it already holds 6 entries or the index or its table
+                    ' address is not adjacent. For example, with indexes 4, 5, 7, at 7 startByte is 3 and
                     ' startPosition is 4, so 6 <> 4 and indexes 4 and 5 are flushed. On the first
                     ' pass both values are 0, so nothing is flushed.
-                    If startByte >= 6 OrElse (startByte * 2) <> startPosition Then
+                    If startByte >= 6 OrElse (startByte * 2) <> startPosition OrElse (CInt(GetSnvtIdAddress(index)) - CInt(GetSnvtIdAddress(startIndex))) <> startPosition Then
                         ' The array has startPosition - 1 elements. Two entries (startPosition 4)
                         ' give 3 bytes, which end at the type byte of the second entry.
                         Dim writebytes(startPosition - 2) As Byte
