@@ -85,9 +85,9 @@ Namespace Lon.Lns.Plugin
 
         Private Sub LoadCollection(ByVal owner As Object)
             Dim loader As New LnsEntityCollectionLoader(owner, "ComponentApps", GetType(LnsPluginCommandInfo))
-            ' When the interop owner is a network, each load first opens the network and points
+            ' When the owner is a network, each load first opens the network and points
             ' the loader at its current system object.
-            If TypeOf owner Is Echelon.LNS.Interop.LcaNetwork Then
+            If TypeOf m_Owner Is LnsNetwork Then
                 AddHandler loader.Loading, New LnsEntityCollectionLoader.LoadingEventHandler(AddressOf OnComponentAppsCollectionLoading)
             End If
             m_PluginCommandInfos = New GenericNetworkObjectCollection(Of LnsPluginCommandInfo)(Me, "Plug-In Command Infos", loader)
@@ -224,10 +224,10 @@ Namespace Lon.Lns.Plugin
                         Try
                             info.NotifyProcessChanged(New ProcessingEventArgs("Removing plug-in commands", _
                                                         String.Format("Removing the command '{0}' from the device template '{1}'", comp.Name, Me.Name), ProcessingEvents.ProcessingMethod))
-                            ' The local entry is removed before the LNS entry. If the LNS removal
-                            ' fails, the local entry is already gone.
-                            Me.PluginCommandInfos.Remove(comp)
+                            ' The LNS entry is removed before the local entry. If the LNS removal
+                            ' fails, the local entry is kept.
                             Me.GetComponentApps.Remove(comp.Name)
+                            Me.PluginCommandInfos.Remove(comp)
                         Catch ex As OperationCanceledException
                             Throw
                         Catch ex As Exception
