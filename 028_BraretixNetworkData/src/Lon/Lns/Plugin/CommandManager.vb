@@ -164,15 +164,18 @@ Namespace Lon.Lns.Plugin
                 Dim info As LonMarkObjectCommandInfo = plugin.Commands.LonMarkObjectCommands(0)
                 Try
                     For Each obj As LnsLonMarkObject In template.LonMarkObjects
-                        If info.ConditionMatchs(obj) Then
-                            Using [interface] As New CommandAgent(obj)
-                                ' Overwritten for each matching object, so it always names the
-                                ' object being processed.
-                                info.LocationName = String.Format("on the lonmarkObject '{0}' in the device template '{1}'", obj.Name, template.Name)
-                                RemovePluginCommand(info, [interface])
-                            End Using
+                        For Each cmd As LonMarkObjectCommandInfo In plugin.Commands.LonMarkObjectCommands
+                            info = cmd
+                            If info.ConditionMatchs(obj) Then
+                                Using [interface] As New CommandAgent(obj)
+                                    ' Overwritten for each matching object, so it always names the
+                                    ' object being processed.
+                                    info.LocationName = String.Format("on the lonmarkObject '{0}' in the device template '{1}'", obj.Name, template.Name)
+                                    RemovePluginCommand(info, [interface])
+                                End Using
 
-                        End If
+                            End If
+                        Next
                     Next
 
                 Catch ex As OperationCanceledException
@@ -206,10 +209,16 @@ Namespace Lon.Lns.Plugin
             Dim title As String = OpenSubsession(plugin, plugin.ProgramIds.Count + 1)
             Dim formatedMsg As String = title & "{0}"
 
-            'Unregister register command 
-            RemovePluginCommand(plugin.Commands(0), DirectCast(Owner, CommandAgent))
+            Try
+                'Unregister register command 
+                Using [interface] As CommandAgent = GetCommandAgent(Owner)
+                    RemovePluginCommand(plugin.Commands(0), [interface])
+                End Using
 
-            plugin.OnProcessingEvent(Me, New ProcessingEventArgs(title, String.Format(formatedMsg, String.Empty), ProcessingEvents.ProcessingMethod))
+                plugin.OnProcessingEvent(Me, New ProcessingEventArgs(title, String.Format(formatedMsg, String.Empty), ProcessingEvents.ProcessingMethod))
+            Finally
+                plugin.OnProcessingEvent(Me, New ProcessingEventArgs(title, String.Format(formatedMsg, String.Empty), ProcessingEvents.EndSubsession))
+            End Try
         End Sub
 
 #End Region
@@ -538,11 +547,13 @@ Namespace Lon.Lns.Plugin
             AddRegisterCommand(plugin)
 
             'register the commands
-            For Each info As CommandInfo In plugin.Commands
-                ' Owner must itself be a CommandAgent here, otherwise DirectCast throws
-                ' InvalidCastException.
-                RegisterCommandWithEvents(plugin, title, formatedMsg, info, DirectCast(Owner, CommandAgent))
-            Next
+            Using [interface] As CommandAgent = GetCommandAgent(Owner)
+                For Each info As CommandInfo In plugin.Commands
+                    ' For an owner that is neither a network nor an object server the agent is
+                    ' Nothing, and AddPluginCommand does nothing.
+                    RegisterCommandWithEvents(plugin, title, formatedMsg, info, [interface])
+                Next
+            End Using
 
             plugin.OnProcessingEvent(Me, New ProcessingEventArgs(title, String.Format(formatedMsg, String.Empty), ProcessingEvents.EndSubsession))
         End Sub
@@ -571,7 +582,7 @@ Namespace Lon.Lns.Plugin
         End Sub
 
         Private Sub RegisterCommandWithEvents(plugin As PluginInfo, title As String, formatedMsg As String, command As CommandInfo, [interface] As CommandAgent)
-            Dim specificTitle As String = String.Format("{0}: {1} command '{2}'.", formatedMsg, "{0}", command.CommandId.ToString.ToLower)
+            Dim specificTitle As String = String.Format("{0}: {1} command '{2}'.", title, "{0}", command.CommandId.ToString.ToLower)
 
             Try
                 AddPluginCommand(command, [interface])
@@ -705,14 +716,16 @@ Namespace Lon.Lns.Plugin
             Dim pluginActivexName As String = String.Empty
             If listOfEntries.Count > 0 Then
                 Dim parentKey As Microsoft.Win32.RegistryKey = My.Computer.Registry.LocalMachine.OpenSubKey(LnsRegistryPluginsPath, True)
-                For Each entry As String In listOfEntries
-                    ' DeleteSubKey throws InvalidOperationException for a key that has subkeys.
-                    ' Opening the key for writing fails without write access to
-                    ' HKEY_LOCAL_MACHINE.
-                    parentKey.DeleteSubKey(entry)
-                Next
-
-                parentKey.Close()
+                Try
+                    For Each entry As String In listOfEntries
+                        ' DeleteSubKey throws InvalidOperationException for a key that has subkeys.
+                        ' Opening the key for writing fails without write access to
+                        ' HKEY_LOCAL_MACHINE.
+                        parentKey.DeleteSubKey(entry)
+                    Next
+                Finally
+                    parentKey.Close()
+                End Try
 
             End If
         End Sub
