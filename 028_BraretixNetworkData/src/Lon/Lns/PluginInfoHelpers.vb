@@ -167,7 +167,7 @@ Namespace Lon.Lns
         Public Overridable Function Clone() As ObjectProperty
 
             If (Me.m_PropertyLinked) Then
-                Return New ObjectProperty(Me.m_Name, Me.m_Arguments, Me.m_LinkedPropertyOwner, Me.m_LinkedName, Me.m_LinkedArguments)
+                Return New ObjectProperty(Me.m_Name, Me.m_Arguments, Me.m_LinkedPropertyOwner, Me.m_LinkedName, Me.m_LinkedArguments, Me.m_LinkedBindingFlag)
             End If
 
             If (Me.m_BindingFlag = BindingFlags.InvokeMethod) Then
