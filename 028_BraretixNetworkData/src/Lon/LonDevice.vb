@@ -284,10 +284,12 @@ Public MustInherit Class LonDevice
     Private Sub OnRefreshStateInBackground(ByVal state As Object)
         ' Monitor is reentrant, so RefreshState can take the same lock again on this thread.
         If Monitor.TryEnter(m_StateLock) Then
-            ' Invoke refresh states
-            RefreshState()
-
-            Monitor.Exit(m_StateLock)
+            Try
+                ' Invoke refresh states
+                RefreshState()
+            Finally
+                Monitor.Exit(m_StateLock)
+            End Try
         End If
     End Sub
 
