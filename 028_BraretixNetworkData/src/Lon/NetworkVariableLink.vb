@@ -82,7 +82,7 @@ Namespace Lon
             If Not (TypeOf obj Is NetworkVariableLink) Then Return False
             ' Compares subnet, node and the stored name only; the index and the resolved
             ' variable's name play no part.
-            Return DirectCast(obj, NetworkVariableLink).SubnetId = m_SubnetId And DirectCast(obj, NetworkVariableLink).NodeId = m_NodeId And DirectCast(obj, NetworkVariableLink).NetworkVariableName = m_NetworkVariableName
+            Return DirectCast(obj, NetworkVariableLink).SubnetId = m_SubnetId And DirectCast(obj, NetworkVariableLink).NodeId = m_NodeId And DirectCast(obj, NetworkVariableLink).m_NetworkVariableName = m_NetworkVariableName
         End Function
 
         Public Shared Operator =(ByVal obj1 As NetworkVariableLink, ByVal obj2 As NetworkVariableLink) As Boolean
