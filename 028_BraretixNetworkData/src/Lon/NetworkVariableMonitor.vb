@@ -47,22 +47,26 @@ Public Class NetworkVariableMonitor
 
     Public Sub RegisterVariable(ByVal variable As NetworkVariable)
         ' A variable that is already registered is skipped, so its handler is attached only once.
-        If Not (m_Variables.Contains(variable)) Then
-            m_Variables.Add(variable)
-            AddHandler variable.ValueChanged, AddressOf OnNetworkVariableValueChanged
-        End If
+        SyncLock m_Variables
+            If Not (m_Variables.Contains(variable)) Then
+                m_Variables.Add(variable)
+                AddHandler variable.ValueChanged, AddressOf OnNetworkVariableValueChanged
+            End If
+        End SyncLock
     End Sub
 
     Public Sub UnregisterVariable(ByVal variable As NetworkVariable)
-        If m_Variables.Contains(variable) Then
-            m_Variables.Remove(variable)
-            RemoveHandler variable.ValueChanged, AddressOf OnNetworkVariableValueChanged
-        End If
+        SyncLock m_Variables
+            If m_Variables.Contains(variable) Then
+                m_Variables.Remove(variable)
+                RemoveHandler variable.ValueChanged, AddressOf OnNetworkVariableValueChanged
+            End If
+        End SyncLock
     End Sub
 
     Public Sub StartMonitoring()
-        m_PollThreadWaitHandle.Set()
         m_Running = True
+        m_PollThreadWaitHandle.Set()
     End Sub
 
     Public Sub StopMonitoring()
@@ -75,17 +79,20 @@ Public Class NetworkVariableMonitor
     Private Sub OnPollThreadStart()
         Do While True
             m_PollThreadWaitHandle.WaitOne()
-            Try
-
-                ' Any exception ends the current pass silently, and polling resumes after the
-                ' sleep.
-                For Each networkVariable As NetworkVariable In m_Variables
-                    If m_Running Then
+            Dim snapshot As NetworkVariable()
+            SyncLock m_Variables
+                snapshot = m_Variables.ToArray()
+            End SyncLock
+            ' An exception from one variable is logged and the pass continues with the next.
+            For Each networkVariable As NetworkVariable In snapshot
+                If m_Running Then
+                    Try
                         networkVariable.Refresh()
-                    End If
-                Next networkVariable
-            Catch ex As Exception
-            End Try
+                    Catch ex As Exception
+                        ErrorManager.LogErrorBackgroundOnly(ex)
+                    End Try
+                End If
+            Next networkVariable
             ' The interval counts from the end of each pass.
             Thread.Sleep(m_PollInterval)
         Loop
