@@ -137,7 +137,7 @@ Public Class ProgramIdInfo
     ''' <remarks></remarks>
     Private Sub ReadProgramId()
         'Standard development ...........
-        m_StandardDevelopment = m_ProgramId.Substring(0, 1) = 9
+        m_StandardDevelopment = m_ProgramId.Substring(0, 1) = "9"
 
         'Manufacturer number ............
         m_ManufacturerNumber = Convert.ToInt64(m_ProgramId.Substring(1, 5), 16)
