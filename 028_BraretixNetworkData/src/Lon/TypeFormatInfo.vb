@@ -614,6 +614,13 @@ Namespace Lon
         End Function
 
         ''' <summary>
+        ''' Returns a hash code matching <see cref="Equals"/>, based on <see cref="FullFormatName"/> ignoring case.
+        ''' </summary>
+        Public Overrides Function GetHashCode() As Integer
+            Return StringComparer.InvariantCultureIgnoreCase.GetHashCode(Me.FullFormatName)
+        End Function
+
+        ''' <summary>
         ''' Determines of two instances of <see cref="TypeFormatInfo"/> are equal.
         ''' </summary>
         Public Shared Overloads Operator =(ByVal format1 As TypeFormatInfo, ByVal format2 As TypeFormatInfo) As Boolean
