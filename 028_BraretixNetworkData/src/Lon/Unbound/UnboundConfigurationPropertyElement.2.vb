@@ -141,6 +141,7 @@ Namespace Lon.Unbound
         ''' <remarks>Should only be used by the Data Model</remarks>
         Friend Sub FastSetRawValue(ByVal value As Byte())
             m_RawValue = value
+            MyBase.RawValue = value
         End Sub
 
         Public Overrides Sub Save(ByVal force As Boolean)
