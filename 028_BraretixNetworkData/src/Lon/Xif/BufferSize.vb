@@ -29,7 +29,7 @@ Public Enum BufferSize
     Size66 = 11
     <DisplayName(BufferSize.Size82, "82")>
     Size82 = 12
-    <DisplayName(BufferSize.Size95, "95")>
+    <DisplayName(BufferSize.Size95, "114")>
     Size95 = 13
     <DisplayName(BufferSize.Size146, "146")>
     Size146 = 14
