@@ -27,7 +27,7 @@ Public Enum ChannelParameters
     ''' Reserved. ... must be transmitted as zero on output from a compliant tool and must be ignored on input to a tool (to allow future expansion).
     ''' </summary>
     ''' <remarks></remarks>
-    <ConstantValue(ChannelParameters.FieldThreeReserved, 1, "Reserved with value 1")>
+    <ConstantValue(ChannelParameters.FieldThreeReserved, 0, "Reserved with value 0")>
     FieldThreeReserved = 2
 
     ''' <summary>
