@@ -58,14 +58,15 @@ Namespace Lon.Xif
                 System.Reflection.BindingFlags.GetProperty
 
             ' Non-public instance properties are found too, and the name match is case-sensitive.
-            ' A missing property, or one whose value is Nothing, throws here. The error is
-            ' swallowed and any value not yet read stays empty, so if the first read fails both
-            ' sides compare as equal.
+            ' A missing property throws here and the error is passed on to the caller. A property
+            ' whose value is Nothing is compared as a null string, which sorts before any text.
             Try
-                obj1Property = obj1.GetType.InvokeMember(propertyName, flags, Nothing, obj1, Nothing).ToString
-                obj2Property = obj2.GetType.InvokeMember(propertyName, flags, Nothing, obj2, Nothing).ToString
+                Dim value1 As Object = obj1.GetType.InvokeMember(propertyName, flags, Nothing, obj1, Nothing)
+                Dim value2 As Object = obj2.GetType.InvokeMember(propertyName, flags, Nothing, obj2, Nothing)
+                obj1Property = If(value1 Is Nothing, Nothing, value1.ToString)
+                obj2Property = If(value2 Is Nothing, Nothing, value2.ToString)
             Catch ex As Exception
-
+                Throw
             End Try
 
             ' The comparison is culture-sensitive and case-sensitive.
