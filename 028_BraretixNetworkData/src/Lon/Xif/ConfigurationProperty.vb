@@ -138,7 +138,11 @@ Namespace Lon.Xif
                 Return (Line(LineValueIndex.Flags).Value And ConfigurationPropertyFlag.NoRestrictions) > 0
             End Get
             Set(value As Boolean)
-                Line(LineValueIndex.Flags).Value = Line(LineValueIndex.Flags).Value Or ConfigurationPropertyFlag.NoRestrictions
+                If value Then
+                    Line(LineValueIndex.Flags).Value = Line(LineValueIndex.Flags).Value Or ConfigurationPropertyFlag.NoRestrictions
+                Else
+                    Line(LineValueIndex.Flags).Value = Line(LineValueIndex.Flags).Value And Not ConfigurationPropertyFlag.NoRestrictions
+                End If
             End Set
         End Property
 #End Region
@@ -340,7 +344,7 @@ Namespace Lon.Xif
                 Return m_Linked
             End Get
             Set(value As Boolean)
-                m_Linked = True
+                m_Linked = value
             End Set
         End Property
 
@@ -1072,11 +1076,13 @@ Namespace Lon.Xif
                 Me.Value = String.Empty
             End If
 
-            ' If the type tree rejects the value, the raw value it already held is written back
-            ' instead.
+            ' If the type tree rejects the value, the value is decoded again from the current
+            ' bytes and the error is raised.
             Try
                 Me.m_Format.TypeRootNode.Value = Me.Value
             Catch ex As Exception
+                Me.UpdateValue(False)
+                Throw
             End Try
             Me.SetRawValues(Me.m_Format.TypeRootNode.RawValue, False)
         End Sub
@@ -1145,13 +1151,14 @@ Namespace Lon.Xif
             Else
                 Try
                     If TypeOf Me Is TableConfigurationProperty Then
-                        Array.Copy(Me.ConfigurationProperties(0).DefaultValues, 0, values, Me.Offset, Me.DefaultValues.Length)
+                        Array.Copy(Me.DefaultValues, 0, values, Me.Offset, Me.DefaultValues.Length)
                     Else
                         Array.Copy(Me.DefaultValues, 0, values, Me.Offset, Me.DefaultValues.Length)
 
                     End If
                 Catch e As Exception
                     Console.WriteLine(e.ToString())
+                    Throw
                 End Try
             End If
         End Sub
