@@ -28,7 +28,7 @@ Public Enum ConfigurationPropertyDimension
     <FieldSeparator(",\x")>
     Flag = 3
 
-    <LinkTypeRange(ConfigurationPropertyDimension.TypeIndex, "Type Index", GetType(Short), 0, 65535)>
+    <LinkTypeRange(ConfigurationPropertyDimension.TypeIndex, "Type Index", GetType(UShort), 0, 65535)>
     <FieldSeparator(",")>
     TypeIndex = 4
 
