@@ -39,7 +39,7 @@ Namespace Lon.Xif
 		''' Number of message tags with authentication that requires non- ECS addressing 
 		''' (address table entry bit 47 is set to 0).
 		''' </summary>
-		<LinkTypeRangeAttribute(DeviceGeneralParameters.NonEcsDomainNumber, "Non-Ecs Message Tags Number", GetType(UInteger), 0, 4294967295, CType(2, UInteger))>
+		<LinkTypeRangeAttribute(DeviceGeneralParameters.NonEcsMessageTagsNumber, "Non-Ecs Message Tags Number", GetType(UInteger), 0, 4294967295, CType(2, UInteger))>
 		NonEcsMessageTagsNumber
 
 		''' <summary>
