@@ -135,10 +135,16 @@ Namespace Lon.Xif
 
         Public Overrides Sub ReadXml(value As XmlElement)
             If TypeOf (Me.Attribute) Is LinkTypeFormatedAttribute Then
-                ' The stored attribute is parsed as hexadecimal, e.g. "1A" becomes 26; the
-                ' fallback is the current formatted value, which parses back correctly only when
-                ' that format is hexadecimal.
-                SetValue(CInt("&H" & Tools.ReadXmlAttribute(value, Name, Me.GetNumericValue())))
+                ' The stored attribute is parsed as hexadecimal when the format is hexadecimal,
+                ' e.g. "1A" becomes 26, and as decimal otherwise; the fallback is the current
+                ' formatted value.
+                Dim formated As LinkTypeFormatedAttribute = DirectCast(Me.Attribute, LinkTypeFormatedAttribute)
+                Dim text As String = Tools.ReadXmlAttribute(value, Name, Me.GetNumericValue())
+                If formated.Format IsNot Nothing AndAlso formated.Format.StartsWith("X", StringComparison.OrdinalIgnoreCase) Then
+                    SetValue(CInt("&H" & text))
+                Else
+                    SetValue(CInt(text))
+                End If
             Else
                 MyBase.ReadXml(value)
             End If
