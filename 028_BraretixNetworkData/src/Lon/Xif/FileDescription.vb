@@ -42,7 +42,7 @@ Namespace Lon.Xif
         ''' <summary>
         ''' &lt;Xif_version&gt;
         ''' </summary>
-        <FormatedString(FileDescription.XifVersion, "XIF Version", GetType(String), "4.402", "{0}")>
+        <FormatedString(FileDescription.XifVersionString, "XIF Version", GetType(String), "4.402", "{0}")>
         XifVersionString
 
     End Enum
