@@ -43,7 +43,7 @@ Namespace Lon.Xif
         ''' Default: 32
         ''' </remarks>
         <LinkTypeFormated(HFile.LonIsiEnable, "LON_ISI_ENABLED", GetType(Byte), "X2")>
-        <DiscreteValue(HFile.LonServicePinTimer, "LON_ISI_ENABLED", "32", New String() {"00", "32"})>
+        <DiscreteValue(HFile.LonIsiEnable, "LON_ISI_ENABLED", "32", New String() {"00", "32"})>
         LonIsiEnable
 
         ''' <summary>
@@ -81,7 +81,7 @@ Namespace Lon.Xif
         ''' If the device supports explicit addressing,  a #define LON_EXPLICIT_ADDRESSING is requiry
         ''' Default: 32 = supported
         ''' </remarks>
-        <LinkTypeFormated(HFile.LonIsiEnable, "LON_EXPLICIT_ADDRESSING", GetType(Byte), "X2")>
+        <LinkTypeFormated(HFile.LonExplicitAddressing, "LON_EXPLICIT_ADDRESSING", GetType(Byte), "X2")>
         <DiscreteValue(HFile.LonExplicitAddressing, "LON_EXPLICIT_ADDRESSING", "32", New String() {"00", "32"})>
         LonExplicitAddressing
 
@@ -173,7 +173,7 @@ Namespace Lon.Xif
         ''' <remarks>
         ''' Default: 28
         ''' </remarks>
-        <LinkTypeRange(HFile.LonDmfWindowSize, "LON_APP_INIT_MSG_SIZE", GetType(UInt16), 0, 65535, 28)>
+        <LinkTypeRange(HFile.LonAppInitMsgSize, "LON_APP_INIT_MSG_SIZE", GetType(UInt16), 0, 65535, 28)>
         LonAppInitMsgSize
 
         ''' <summary>
@@ -267,7 +267,7 @@ Namespace Lon.Xif
         ''' #define LON_NVDESC_PERSISTENT_FIELD Attributes
         ''' Default: Attributes
         ''' </remarks>
-        <ConstantStringValue(HFile.LonNvDescOutputField, "Attributes", "LON_NVDESC_PERSISTENT_FIELD")>
+        <ConstantStringValue(HFile.LonNvDescPersistentField, "Attributes", "LON_NVDESC_PERSISTENT_FIELD")>
         LonNvDescPersistentField
 
         ''' <summary>
