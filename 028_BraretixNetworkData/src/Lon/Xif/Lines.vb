@@ -102,7 +102,7 @@ Namespace Lon.Xif
             Dim index As Integer
             For Each item As XmlElement In value.SelectNodes(String.Format("{0}/{1}", groupName, itemName))
                 index = Tools.ReadXmlAttribute(item, "index", -1)
-                If index > 0 Then Me.Line(index).ReadXml(item)
+                If index >= 0 Then Me.Line(index).ReadXml(item)
             Next
         End Sub
 
