@@ -31,7 +31,7 @@ Namespace Lon.Xif
 		''' <summary>
 		''' Max Rate
 		''' </summary>
-		<LinkTypeRange(MessageTagDimension.MaxRate, "Average Rate", GetType(Byte), 0, 250, 0)>
+		<LinkTypeRange(MessageTagDimension.MaxRate, "Max Rate", GetType(Byte), 0, 250, 0)>
 		MaxRate
 
 		''' <summary>
