@@ -169,7 +169,7 @@ Public Class NetworkVariableDescriptor
             Return ExtensionRecords And ArraySizeMask
         End Get
         Set(ByVal value As Byte)
-            ExtensionRecords = ExtensionRecords Or (value And ArraySizeMask)
+            ExtensionRecords = (ExtensionRecords And Not ArraySizeMask) Or (value And ArraySizeMask)
         End Set
     End Property
 
@@ -193,8 +193,7 @@ Public Class NetworkVariableDescriptor
         Me.UpdateOffline = Me.Owner.OfflineFlag
         Me.Synchronized = Me.Owner.Synchronized
 
-        ' The ArraySize setter only ORs bits in, so this reset to 0 must come before it. Otherwise
-        ' bits from a previous owner would stay set.
+        ' The extension byte is reset to 0 before its fields are rebuilt from the owner.
         Me.ExtensionRecords = 0
         If Me.ExtensionRecord = False Then Exit Sub
         Me.MaximumRate = Me.Owner.MaxRate > 0
