@@ -2141,7 +2141,7 @@ Public Class ShortStackDevBuilder
                                 " */                                                                         " & Environment.NewLine & _
                                 "#ifndef LON_FILE_COUNT                                                      " & Environment.NewLine & _
                                 "#   ifdef NUM_FILES                                                         " & Environment.NewLine & _
-                                "#       define LON_FILE_COUNT    NUMBER_OF_FILE                             " & Environment.NewLine & _
+                                "#       define LON_FILE_COUNT    NUM_FILES                                  " & Environment.NewLine & _
                                 "#   else                                                                    " & Environment.NewLine & _
                                 "#       define LON_FILE_COUNT    {0}                                        " & Environment.NewLine & _
                                 "#   endif                                                                   " & Environment.NewLine & _
@@ -3253,9 +3253,9 @@ Public Class ShortStackDevBuilder
         For counter = XifManager.MessageTags.Count - 1 To 0 Step -1
             tag = XifManager.MessageTags(counter)
             type = IIf(tag.Bindable,
-                       "tag only allows for explicit addressing",
-                       "tag allows for implicit addressing")
-            value = tag.Bindable.ToString.ToUpper
+                       "tag allows for implicit addressing",
+                       "tag only allows for explicit addressing")
+            value = (Not tag.Bindable).ToString.ToUpper
             MtTable = String.Format("{0}{1} {2}{3}", vbTab, GetStringWithFixedLength(12, value & sep, " "c), GetLineComment(type, 0), Environment.NewLine) & MtTable
             sep = ","
         Next
@@ -3555,6 +3555,9 @@ Public Class ShortStackDevBuilder
         Dim CpListToBeMovedToLast As New List(Of TableConfigurationProperty)
         Dim Counter As Short
         Dim separator As String
+        If cpList.Count = 0 Then
+            Exit Sub
+        End If
         list.Add(cpList(0))
 
         Dim Cp As TableConfigurationProperty
