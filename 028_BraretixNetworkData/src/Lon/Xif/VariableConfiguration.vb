@@ -29,7 +29,7 @@ Namespace Lon.Xif
         <BooleanValue(VariableConfiguration.ServiceTypeChangeable, "Service Type Changeable", True)> ServiceTypeChangeable
         <BooleanValue(VariableConfiguration.UseAuthentication, "Use Authentication By Default", False)> UseAuthentication
         <BooleanValue(VariableConfiguration.UseAuthenticationChangeable, "Use Authentication Changeable", True)> UseAuthenticationChangeable
-        <BooleanValue(VariableConfiguration.UseAuthenticationChangeable, "Use Priority By Default", False)> UsePriority
+        <BooleanValue(VariableConfiguration.UsePriority, "Use Priority By Default", False)> UsePriority
         <BooleanValue(VariableConfiguration.UsePriorityChangeable, "Use Priority Changeable", True)> UsePriorityChangeable
         <BooleanValue(VariableConfiguration.Polled, "Polled", False)> Polled
         <BooleanValue(VariableConfiguration.Synchronized, "Synchronized", False)> Synchronized
