@@ -40,6 +40,7 @@ Namespace Lon.Xif
             networkRoot.AppendChild(device)
             doc.AppendChild(networkRoot)
             doc.Save(filePath)
+            Return True
         End Function
 
         Private Sub AddHeader(doc As XmlDocument)
