@@ -62,7 +62,7 @@ Namespace Lon.Xif
             definition += String.Format("{0}Copyright (c) 1989 - 2006  Echelon Corp", Environment.NewLine)
             ' The en-US culture keeps day and month names in English, matching the three-letter
             ' groups of the parser's "Run on" pattern.
-            definition = definition & String.Format("{0}All Rights Reserved.  Run on {1}{0}", Environment.NewLine, DateTime.Now.ToString("ddd MMM dd hh:mm:ss yyyy", Globalization.CultureInfo.CreateSpecificCulture("en-US")))
+            definition = definition & String.Format("{0}All Rights Reserved.  Run on {1}{0}", Environment.NewLine, DateTime.Now.ToString("ddd MMM dd HH:mm:ss yyyy", Globalization.CultureInfo.CreateSpecificCulture("en-US")))
             definition = definition & String.Format("{0}{1}", Environment.NewLine, ProgramId.ToString(FileScope.ManufacturerDeviceClassSubclassAndModel, True))
             Return definition
         End Function
@@ -94,11 +94,11 @@ Namespace Lon.Xif
             End If
 
             Dim selfDocumentation As String = Me.SelfDocumentation
-            ' Text up to the first ";" is dropped. Without ";", text holding "3.4@" is the object
-            ' list itself and is dropped so it is not written twice.
+            ' Text up to the first ";" is dropped. Without ";", text holding a version such as
+            ' "3.4@" is the object list itself and is dropped so it is not written twice.
             If selfDocumentation.Contains(";") Then
                 selfDocumentation = selfDocumentation.Substring(selfDocumentation.IndexOf(";") + 1)
-            ElseIf selfDocumentation.Contains("3.4@") Then
+            ElseIf Text.RegularExpressions.Regex.IsMatch(selfDocumentation, "\d+\.\d+@") Then
                 selfDocumentation = String.Empty
             End If
             If Not String.IsNullOrEmpty(selfDocumentation) AndAlso Not String.IsNullOrEmpty(definition) Then _
@@ -110,9 +110,10 @@ Namespace Lon.Xif
                 Return definition
 
             End If
-            ' The text is wrapped into lines by the helper and always ends with a line break, so
-            ' the result is not empty here.
-            definition = Tools.ConvertToMultipleLinesBySixtyCharacters(definition) & Environment.NewLine
+            ' The text is wrapped into lines by the helper and ends with a line break. Empty text
+            ' becomes "*".
+            If Not String.IsNullOrEmpty(definition) Then _
+                definition = Tools.ConvertToMultipleLinesBySixtyCharacters(definition) & Environment.NewLine
             If String.IsNullOrEmpty(definition) Then
                 definition = "*"
             End If
