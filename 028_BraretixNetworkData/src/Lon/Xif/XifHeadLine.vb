@@ -27,6 +27,6 @@ Namespace Lon.Xif
         ''' <summary>
         ''' The header's last line is the constant "*".
         ''' </summary>
-        <ConstantStringValue(XifHeadLine.BlankLine, "*", "End Line")> EndLine
+        <ConstantStringValue(XifHeadLine.EndLine, "*", "End Line")> EndLine
     End Enum
 End Namespace
