@@ -546,7 +546,7 @@ Public Class XmlFirmwareManager
         values = New String(3) {}
         typeId = Tools.ReadXmlAttribute(item, "fileType", "")
         If IsNumeric(typeId) Then
-            typeId = XifManager.ShortStackDevBuilder.FileTypes.Item(2)
+            typeId = XifManager.ShortStackDevBuilder.FileTypes.Item(CInt(typeId))
         End If
         values(0) = Tools.ReadXmlAttribute(item, "name", "")
         values(1) = Tools.ReadXmlAttribute(item, "sizeString", "")
@@ -1168,6 +1168,7 @@ Public Class XmlFirmwareManager
                 Throw New Exception(String.Format("The nv {0}'s 'defaultValueTypeName' {3} mismatches with the inherited cp ({1})'s length {2}!", nvName, configurationProperty.Table.CFileName, configurationProperty.Length, typeInfo.TypeName))
             End If
         End If
+        If Not list.Contains(configurationProperty) Then list.Add(configurationProperty)
     End Sub
 
     Private Sub ReadConfigurationPropertyElements(item As XmlElement, cp As ConfigurationProperty)
