@@ -72,20 +72,22 @@ Namespace Lon.Xif
       ' OutputFileName is assigned, and XifFileName has no setter.
       Me.m_XifDecoder = New XifFile(Me.m_XifFileName)
       Me.m_OutputWriter = New XmlTextWriter(Me.m_OutputFileName, Encoding.UTF8)
+      Try
+        ' Recreated on every run because Dictionary.Add throws on a key that is already present, so
+        ' reusing the builder would fail.
+        Me.m_ConfigurationPropertySlotNames = New Dictionary(Of ConfigurationProperty, String)()
 
-      ' Recreated on every run because Dictionary.Add throws on a key that is already present, so
-      ' reusing the builder would fail.
-      Me.m_ConfigurationPropertySlotNames = New Dictionary(Of ConfigurationProperty, String)()
+        If WriteAXSlotNames Then
+          GenerateAXConfigurationPropertySlotNames()
+        End If
 
-      If WriteAXSlotNames Then
-        GenerateAXConfigurationPropertySlotNames()
-      End If
-
-      CType(Me.m_OutputWriter, XmlTextWriter).Formatting = Formatting.Indented
-      Me.m_OutputWriter.WriteStartDocument()
-      WriteTemplate()
-      Me.m_OutputWriter.WriteEndDocument()
-      Me.m_OutputWriter.Close()
+        CType(Me.m_OutputWriter, XmlTextWriter).Formatting = Formatting.Indented
+        Me.m_OutputWriter.WriteStartDocument()
+        WriteTemplate()
+        Me.m_OutputWriter.WriteEndDocument()
+      Finally
+        Me.m_OutputWriter.Close()
+      End Try
     End Sub
 
     Public Function BuildXml(ByVal xif As String) As String
