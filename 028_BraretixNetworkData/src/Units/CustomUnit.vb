@@ -17,8 +17,8 @@ Namespace Units
         ''' Once defined, the unit is non-modifiable.
         ''' </summary>
         Public Sub New(name As String, shortName As String, scale As Double, offset As Double, measurementSystem As MeasurementSystem)
-            ' CInt rounds the offset to a whole number, e.g. 2.5 becomes 2.
-            MyBase.New(New UnitGroup(), name, shortName, EngineeringUnits.Custom, scale, CInt(offset), measurementSystem)
+            ' The offset is passed through with its fractional part, e.g. 2.5 stays 2.5.
+            MyBase.New(New UnitGroup(), name, shortName, EngineeringUnits.Custom, scale, offset, measurementSystem)
         End Sub
     End Class
 End Namespace

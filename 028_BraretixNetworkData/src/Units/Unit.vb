@@ -100,7 +100,7 @@ Namespace Units
             End If
         End Sub
 
-        Protected Sub New(ByVal group As UnitGroup, ByVal name As String, ByVal shortName As String, ByVal id As EngineeringUnits, ByVal scale As Double, ByVal offset As Integer, ByVal measurementSystem As MeasurementSystem)
+        Protected Sub New(ByVal group As UnitGroup, ByVal name As String, ByVal shortName As String, ByVal id As EngineeringUnits, ByVal scale As Double, ByVal offset As Double, ByVal measurementSystem As MeasurementSystem)
             m_Group = group
             m_ShortName = shortName
             m_Name = name
