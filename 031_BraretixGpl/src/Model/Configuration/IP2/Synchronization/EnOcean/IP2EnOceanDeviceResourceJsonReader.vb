@@ -9,6 +9,7 @@ Imports Braretix.Shared.Properties
 Imports Braretix.Shared.Tools
 Imports Newtonsoft.Json.Linq
 Imports System.Globalization
+Imports System.Linq
 Imports System.Reflection
 
 Namespace Model.Configuration.IP2.Synchronization.EnOcean
@@ -131,7 +132,18 @@ Namespace Model.Configuration.IP2.Synchronization.EnOcean
 
                 ' Only points that already exist are read, each located by its Name value. JSON
                 ' items that match no point are ignored.
-                Dim enOceanPointJItem As JContainer = DirectCast(pointsJItems.SelectToken(enOceanPoint.Name.Value), JContainer)
+                Dim enOceanPointJItem As JContainer
+                If TypeOf pointsJItems Is JArray Then
+                    ' The item names its point under the JSON name the point's own attribute
+                    ' provider gives Name.
+                    Dim pointAttributes As New JsonAttributeResolver()
+                    Call New IP2EnOceanPointJsonAttributeProvider().GetPropertiesAttributes(enOceanPoint, pointAttributes.PropertyExternalAttributes)
+                    Dim nameKey As String = pointAttributes.GetJsonPropertyName(enOceanPoint.Name)
+                    enOceanPointJItem = pointsJItems.Children(Of JObject)().FirstOrDefault(
+                        Function(item) String.Equals(item.Value(Of String)(nameKey), CStr(enOceanPoint.Name.Value)))
+                Else
+                    enOceanPointJItem = DirectCast(pointsJItems.SelectToken(enOceanPoint.Name.Value), JContainer)
+                End If
 
                 ObjectJsonHelper.ReadFromJToken(enOceanPoint, enOceanPointJItem, ReaderResolver)
             Next
