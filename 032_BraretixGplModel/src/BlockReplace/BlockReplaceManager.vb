@@ -343,12 +343,15 @@ Namespace BlockReplace
                         ' The group object itself is stored, so later merges change it.
                         BlockReplaceGroups(group.Name.ToLower()) = group
                     Else
-                        ' Keeps the incoming name casing. Only elements are copied, so the new
-                        ' group starts with no port pairs.
+                        ' Keeps the incoming name casing. Elements are cloned and port pairs are
+                        ' copied into the new group.
                         Dim newGroup = New BlockReplaceGroupInfo(group.Name)
                         BlockReplaceGroups(group.Name.ToLower()) = newGroup
                         For Each element In group.Elements
                             newGroup.Elements.Add(element.Clone())
+                        Next
+                        For Each eltTip In group.EquivalentPortNamesPairs
+                            newGroup.EquivalentPortNamesPairs.Add(eltTip)
                         Next
                     End If
                 End If
