@@ -168,11 +168,11 @@ Namespace CodeLibrary
 
 			Dim copy As CodeLibraryProjectLink = DirectCast(Clone(), CodeLibraryProjectLink)
 
-			intoNode.Nodes.Add(copy)
+			' IO.File.Copy does not overwrite, so it throws when the target file exists. The
+			' copy node is added only after the file copy has succeeded.
+			IO.File.Copy(Path, IO.Path.Combine(intoNode.Path, FileName))
 
-			' IO.File.Copy does not overwrite, so it throws when the target file exists. By then
-			' the copy node has already been added.
-			IO.File.Copy(Path, copy.Path)
+			intoNode.Nodes.Add(copy)
 
 			Return copy
 
