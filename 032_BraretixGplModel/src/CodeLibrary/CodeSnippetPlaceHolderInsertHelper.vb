@@ -296,7 +296,7 @@ Namespace CodeLibrary
         Private Sub InsertRelationsIntoManager(manager As ResourceManager, snippetResource As ResourceUsageInfo, projectResource As ResourceUsageInfo)
             If HasToModifyProjectResource(snippetResource, projectResource, manager, False, True) Then
                 For Each relation As ResourceRelationship In m_TemporaryResourceManager.Relations
-                    Dim resourceCreated As Boolean
+                    Dim resourceCreated As Boolean = False
                     ' Relations to types the project platform marks Internal are not copied.
                     If relation.FromResource Is snippetResource AndAlso (manager.Project.DevicePlatform.GetResourceMode(relation.ToResource.GetType) And ResourceMode.Internal) <> ResourceMode.Internal Then
                         Dim projectToResource As ResourceUsageInfo
