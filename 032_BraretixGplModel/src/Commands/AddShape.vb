@@ -56,6 +56,7 @@ Namespace Commands
 		Public Overrides Sub Undo()
 			' State is taken again just before removal, so the next Execute restores the links and
 			' index as they were at undo time.
+			m_Backup.Clear()
 			Backup(m_Shape)
 			m_Document.Shapes.Remove(m_Shape)
 		End Sub
