@@ -80,7 +80,10 @@ Public Class CommonGenericBlockReferenceAnalysisHandler
                         If (TypeOf shape Is IGenericBlock) Then
                             ' A later shape type with the same resource type overwrites the
                             ' earlier mapping.
-                            m_ResourceGenericBlockTypeMappings(GetGenericBlockAssociatedResourceType(shape)) = shape.[GetType]()
+                            Dim resourceType = GetGenericBlockAssociatedResourceType(shape)
+                            If (resourceType IsNot Nothing) Then
+                                m_ResourceGenericBlockTypeMappings(resourceType) = shape.[GetType]()
+                            End If
                         End If
                     End If
                 Next
