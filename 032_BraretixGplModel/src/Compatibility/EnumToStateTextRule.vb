@@ -120,11 +120,13 @@ Public Class EnumToStateTextRule
 		If Not String.IsNullOrEmpty(memberText) Then
 			Dim newDefaultValue As Integer = -1
 			For Each member As FixedValueEnumerationMember In stateTextEnum.Members
-				' Matching is by text prefix, ignoring case, and the first hit wins: a default
-				' "On" matches whichever of "On" or "Online" comes first.
-				If member.TextValue.StartsWith(memberText, StringComparison.InvariantCultureIgnoreCase) Then
+				' Matching ignores case. An exact text match wins; otherwise the first member whose
+				' text starts with the default text is used.
+				If String.Equals(member.TextValue, memberText, StringComparison.InvariantCultureIgnoreCase) Then
 					newDefaultValue = member.NumericValue
 					Exit For
+				ElseIf newDefaultValue = -1 AndAlso member.TextValue.StartsWith(memberText, StringComparison.InvariantCultureIgnoreCase) Then
+					newDefaultValue = member.NumericValue
 				End If
 			Next
 			' -1 marks that no member matched, and in that case the default is kept as it was.
