@@ -125,25 +125,26 @@ Namespace Compatibility
                         Catch ex As Exception
 
                             Dim innerException As FileNotFoundException = TryCast(ex.InnerException, FileNotFoundException)
+                            Dim missingInfo As MissingReferenceInfo
                             If innerException IsNot Nothing Then
 
-                                UnknownBlock._MissingRerences.Enqueue(
+                                missingInfo =
                                     New MissingReferenceInfo(
                                         typeName,
                                         assemblyName,
-                                        innerException.FileName.Substring(0, innerException.FileName.IndexOf(","))
+                                        If(innerException.FileName.Contains(","), innerException.FileName.Substring(0, innerException.FileName.IndexOf(",")), innerException.FileName)
                                     )
-                                )
                             Else
 
-                                UnknownBlock._MissingRerences.Enqueue(
+                                missingInfo =
                                     New MissingReferenceInfo(
                                         typeName,
                                         assemblyName
                                     )
-                                )
 
                             End If
+                            UnknownBlock._MissingRerences.Enqueue(missingInfo)
+                            Me.m_MissingReferenceList.Add(missingInfo)
                             Return GetType(UnknownBlock)
                         End Try
                     End If
@@ -164,13 +165,14 @@ Namespace Compatibility
 
         Private Function m_AppDomain_AssemblyResolve(sender As Object, args As ResolveEventArgs) As Assembly Handles m_AppDomain.AssemblyResolve
 
+            Dim requestedName As String = New AssemblyName(args.Name).Name
             For Each loadedAssembly As Assembly In AppDomain.CurrentDomain.GetAssemblies()
-                If loadedAssembly.GetName().Name = args.Name Then
+                If loadedAssembly.GetName().Name = requestedName Then
                     Return loadedAssembly
                 End If
             Next
 
-            Dim expectedAssemblyLocation As String = Path.Combine(GeneralSettings.ToolboxRunTimeDirectory, String.Format("{0}.{1}", args.Name, GeneralSettings.ToolboxFileExtension))
+            Dim expectedAssemblyLocation As String = Path.Combine(GeneralSettings.ToolboxRunTimeDirectory, String.Format("{0}.{1}", requestedName, GeneralSettings.ToolboxFileExtension))
             If File.Exists(expectedAssemblyLocation) Then
                 Return Assembly.LoadFrom(expectedAssemblyLocation)
             Else
