@@ -28,6 +28,8 @@ Namespace Compatibility
             If (ProjectSerializationSurrogateSelector._Surrogates.ContainsKey(type)) Then
                 selector = Me
                 Return ProjectSerializationSurrogateSelector._Surrogates(type)
+            ElseIf (Me.m_NextSelector IsNot Nothing) Then
+                Return Me.m_NextSelector.GetSurrogate(type, context, selector)
             Else
                 selector = Nothing
                 Return Nothing
