@@ -18,8 +18,8 @@ Namespace Compilation.Bacnet
             ' the error marks the block.
             Dim block = DirectCast(node.Block, BacnetFloatingOutput), openIndex As Integer, closeIndex As Integer
 
-            ' The NumberOutput branch casts the resource again without this check, so that port
-            ' requires a selected resource.
+            ' The NumberOutput branch casts the resource again, so that port also checks for a
+            ' selected resource and emits nothing without one.
             If block.IndexProperty.Resource IsNot Nothing Then
                 closeIndex = CInt(DirectCast(block.IndexProperty.Resource, BacnetFloatingOutputResource).CloseOutput.Value)
                 openIndex = CInt(DirectCast(block.IndexProperty.Resource, BacnetFloatingOutputResource).OpenOutput.Value)
@@ -65,7 +65,7 @@ Namespace Compilation.Bacnet
                 m_Compiler.Output.AddCodeInstruction(New BacnetInstruction(BacnetInstructionCode.PushDevice, "Read the Position value.",
                                                                            New InstructionParameter() {New LiteralParameter(73, 1)}))
 
-            ElseIf port Is block.NumberOutput Then
+            ElseIf port Is block.NumberOutput AndAlso block.IndexProperty.Resource IsNot Nothing Then
 
                 'The additional output references the analog output context 
                 m_Compiler.Output.AddCodeInstruction(New BacnetInstruction(BacnetInstructionCode.PushData, $"Push {block.Index + 1} to specify the index for the Number output.",
