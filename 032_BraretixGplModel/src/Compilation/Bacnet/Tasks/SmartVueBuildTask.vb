@@ -108,6 +108,8 @@ Namespace Compilation.Bacnet.Tasks
                             If (info.ObjectIdentifier.InstanceId > deviceTemplate.GetComponentMaximumQuantity(GetType(Platforms.Common.DeviceTemplates.HardwareOutputComponent))) Then
                                 If (info.ObjectIdentifier.InstanceId = 7) Then
                                     smartvueRegisterToObject.MemoryElement = BacnetMemoryElement.InternalActuatorDamperPosition
+                                Else
+                                    smartvueRegisterToObject.MemoryElement = BacnetMemoryElement.HardwareOutput
                                 End If
                             Else
                                 smartvueRegisterToObject.MemoryElement = BacnetMemoryElement.HardwareOutput
