@@ -164,7 +164,7 @@ Namespace Compilation.NeuronChip
                     Return New NeuronChipInstruction(NeuronChipInstructionCode.Linear)
 
                 Case InstructionCode.Maximum
-                    Return New NeuronChipInstruction(NeuronChipInstructionCode.Minimum)
+                    Return New NeuronChipInstruction(NeuronChipInstructionCode.Maximum)
 
                 Case InstructionCode.Minimum
                     Return New NeuronChipInstruction(NeuronChipInstructionCode.Minimum)
