@@ -20,7 +20,7 @@ Namespace Compilation.NeuronChip
     ''' </summary>
     <StackBased.InstructionText("MULDIV")> <StackBased.InstructionStackModifier(-2)> MulDiv = &H4A
     <StackBased.InstructionText("DIV")> <StackBased.InstructionStackModifier(-1)> Division = &H5
-    <StackBased.InstructionText("DIV")> <StackBased.InstructionStackModifier(-1)> Modulus = &H38
+    <StackBased.InstructionText("MOD")> <StackBased.InstructionStackModifier(-1)> Modulus = &H38
     <StackBased.InstructionText("DEWP")> <StackBased.InstructionStackModifier(-1)> DewPoint = &H39
     <StackBased.InstructionText("WETB")> <StackBased.InstructionStackModifier(-1)> WetBulb = &H2B
     <StackBased.InstructionText("SQRT")> SquareRoot = &H19
