@@ -51,16 +51,19 @@ Namespace Compilation
             ' task runs.
             RunPreSendTasks(output, project)
 
+            Dim codeSent As Boolean = False
             Try
                 InternalSendOutputToDevice(output, platform, project)
+                codeSent = True
 
-                ' If a success-run post-send task throws, the catch below runs the post-send list
-                ' again with False, so Always tasks can run twice.
+                ' If a success-run post-send task throws, the catch below only rethrows, since the
+                ' code was already sent and the task recorded its own error.
                 RunPostSendTasks(output, project, True)
 
                 Dim trace As Logger = LogManager.GetLogger("PlatformTraceSource")
                 trace.Info(My.Resources.Model_Strings.OutputSender_SendCompilationOutputToDevice_CodeSent)
             Catch ex As Exception
+                If codeSent Then Throw
                 RunPostSendTasks(output, project, False)
 
                 Dim trace As Logger = LogManager.GetLogger("PlatformTraceSource")
