@@ -50,7 +50,7 @@ Namespace Compilation.ShortStack
                 If port Is floatingOutput.PositionOutput Then
                     Me.m_Compiler.Output.AddCodeInstruction(New ShortStackInstruction(ShortStackInstructionCode.PushData, "Push " & floatingOutput.Index & " to specify the index of the element to read.", New ShortStackDataParameter(floatingOutput.Index)))
                     Me.m_Compiler.Output.AddCodeInstruction(New ShortStackInstruction(ShortStackInstructionCode.PushDevice, "Read the Position value.", New LiteralParameter(73, 1)))
-                ElseIf port Is floatingOutput.NumberOutput Then
+                ElseIf port Is floatingOutput.NumberOutput AndAlso Not floatingOutput.IndexProperty.Resource Is Nothing Then
                     ' The Number output is a constant: the resource Index plus one is pushed and
                     ' no device read follows. In VB, + binds tighter than &, so the text shows the
                     ' sum; an Index of 4 gives "Push 5".
