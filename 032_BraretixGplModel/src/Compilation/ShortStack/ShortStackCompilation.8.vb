@@ -306,8 +306,9 @@ Namespace Compilation.ShortStack
               ' on the input variable.
               Throw New NotImplementedException(String.Format("Port {0} is not supported.", port.DisplayName))
 
-              ' Should not happen, just ignore
+              ' Should not happen, pass it on to the caller
             Catch exp As Exception
+              Throw
             End Try
 
         End Select
