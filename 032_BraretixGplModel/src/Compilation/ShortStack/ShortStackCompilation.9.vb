@@ -163,9 +163,11 @@ Namespace Compilation.ShortStack
 		Private Sub GenerateGenericLonMarkObject(ByVal codeCompiler As StackBasedCodeCompiler, ByVal node As CompilationNode, ByVal generationMode As InstructionGenerationMode, ByVal port As IPort)
 			Dim lonMarkObjectResource = CType(node.Block.Project.ResourceManager.CreateInactiveResource(GetType(ShortStackGenericLonMarkObjectResource), 0), ShortStackGenericLonMarkObjectResource)
 
-			If Not lonMarkObjectResource.IsLonMarkObjectSupported(node.Block) AndAlso Not Compiler.GetCompilationState(Of Boolean)(node.Block) Then
-				m_Compiler.Output.AddError(node.Block, Nothing, Nothing, node.Block.Document, String.Format("The controller doesn't support this LonMark object '{0}' (block '{1}').", CType(node.Block, ShortStackGenericLonMarkObject).LonMarkObjectName, node.Block.Name), ErrorSeverity.Critical)
-				Compiler.SetCompilationState(node.Block, True)
+			If Not lonMarkObjectResource.IsLonMarkObjectSupported(node.Block) Then
+				If Not Compiler.GetCompilationState(Of Boolean)(node.Block) Then
+					m_Compiler.Output.AddError(node.Block, Nothing, Nothing, node.Block.Document, String.Format("The controller doesn't support this LonMark object '{0}' (block '{1}').", CType(node.Block, ShortStackGenericLonMarkObject).LonMarkObjectName, node.Block.Name), ErrorSeverity.Critical)
+					Compiler.SetCompilationState(node.Block, True)
+				End If
 				Return
 			End If
 
