@@ -36,8 +36,8 @@ Namespace Compilation.ShortStack
                 Throw New CompiledCodeTooLargeException(String.Format(My.Resources.Model_Strings.ProjectCodeCompiler_VerifyStackSize_ErrorMessage, output.RamUsage, maxAvailableStackSize), output.RamUsage, maxAvailableStackSize)
             End If
 
-            ' ProgramChangeFailedException is logged and swallowed here, so the caller sees a
-            ' normal return and runs post-send tasks as successful.
+            ' ProgramChangeFailedException is logged and rethrown here, so the caller sees the
+            ' failure and does not run post-send tasks as successful.
             Try
                 Dim codeToSend As New FileTransfer
                 codeToSend.FileIndex = memoryMapEntry.FileId
@@ -72,6 +72,7 @@ Namespace Compilation.ShortStack
                 nsPlatform.SendProgramChangeRequest(ObjectRequest.CommitDownload)
             Catch ex As ProgramChangeFailedException
                 ErrorManager.LogError(ex, "The device has not been able to run the code. The error was: ")
+                Throw
             Catch ex As Exception
                 ' Rethrows with the original stack trace.
                 Throw
