@@ -156,7 +156,7 @@ Namespace Compilation.StackBased
       Dim theIndex As Integer
       For index As Integer = firstConsumable To 0 Step -1
 
-        If fromNode.Nodes(index).ToPort.HasConfiguration AndAlso CType(fromNode.Nodes(index).ToPort.Configuration, InputPortConfiguration).DependencyOnly Then
+        If fromNode.Nodes(index).ToPort.HasConfiguration AndAlso TypeOf (fromNode.Nodes(index).ToPort.Configuration) Is InputPortConfiguration AndAlso CType(fromNode.Nodes(index).ToPort.Configuration, InputPortConfiguration).DependencyOnly Then
           ' This port should not be pushed or exchanged on the stack.
           firstConsumable -= 1
           Continue For
