@@ -1041,7 +1041,7 @@ Namespace Compilation.StackBased
                             Me.Output.AddCodeInstruction(CreateInstruction(InstructionCode.Multiplication))
                         End If
 
-                        If conversion.Divider <> 1 Then
+                        If conversion.Divider <> 1 And conversion.Divider <> 0 Then
                             'put value into temp reg for next calculation
                             instruction = CreateInstruction(InstructionCode.PushData)
                             instruction.Comment = "Put Divider value into TOS"
