@@ -220,6 +220,9 @@ Namespace Compilation.StackBased
 
             m_CompositeBlockOutputs.Clear()
 
+            m_IntermediateCodeBuilder.Clear()
+            m_Summary.Clear()
+
             ' A new stream is needed for each compilation, since FinishCompilation disposed the
             ' previous one.
             m_ByteCodeDuringCompilation = New MemoryStream()
