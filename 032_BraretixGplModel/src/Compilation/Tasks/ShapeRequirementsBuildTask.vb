@@ -71,9 +71,9 @@ Namespace Compilation.Tasks
               Dim minResourceIndex As Integer = Platform.GetResourceMinimumIndex(lrp.ResourceType)
               Dim maxResourceIndex As Integer = Platform.GetResourceMaximumIndex(lrp.ResourceType)
               Dim maximumNumberOfResource As Integer = Platform.GetMaximumNumberOfResource(lrp.ResourceType)
-              ' Only the upper bound is tested. The message reports the platform's maximum number
-              ' of resources, not the maximum index.
-              If lrp.ResourceIndex > maxResourceIndex Then
+              ' Both bounds are tested; -1 means no resource is held and is not checked. The message
+              ' reports the platform's maximum number of resources, not the maximum index.
+              If (lrp.ResourceIndex >= 0 AndAlso lrp.ResourceIndex < minResourceIndex) OrElse lrp.ResourceIndex > maxResourceIndex Then
                 Dim resourceString As String = ResourceManager.GetResourceDisplayName(lrp.ResourceType)
                 m_Compiler.GenerateCompilationError(shape, Nothing, String.Format(My.Resources.Model_Strings.ShapeRequirementsBuildTask_VerifyBlockRequirements_MaxInstancesSupported, maximumNumberOfResource, resourceString), ErrorSeverity.Critical)
                 result = False
