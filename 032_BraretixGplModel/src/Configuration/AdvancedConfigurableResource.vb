@@ -128,6 +128,10 @@ Namespace Configuration
 			End If
 			m_Properties = New ObjectPropertyCollection(Of ObjectProperty)()
 			InitializeProperties()
+			If Not m_InDeserializationProcess Then
+				m_PropertyValidatorsEnabled = True
+				m_PropertyValidatorsEnabledBeforeCopy = True
+			End If
 		End Sub
 
 		Protected Overridable Sub OnDeserializationProcessCompleted(context As DeserializationStreamingContext)
