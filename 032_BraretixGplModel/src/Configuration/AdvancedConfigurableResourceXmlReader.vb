@@ -125,8 +125,11 @@ Namespace Configuration
             Try
                 Dim n As System.Xml.XmlNode
                 If inContainerNode Then
-                    ' The container node must hold the root element. If it does not, n is Nothing.
+                    ' The container node must hold the root element. If it does not, the read fails.
                     n = GetRootXmlElementNode(node)
+                    If n Is Nothing Then
+                        Throw New FormatException(String.Format("The container node '{0}' does not hold the root element for {1}.", node.Name, ObjectToRead.GetType().FullName))
+                    End If
                 Else
                     n = node
                 End If
