@@ -237,7 +237,7 @@ Namespace Configuration.Bacnet
             Dim bt As Byte() = MyBase.GetBinaryData(endianness)
 
             'mac address routing is not supported
-            Me.MacAddressPort.SetBinaryData(Me.MacAddressPort.GetBinaryData(endianness), Braretix.Shared.Tools.Endianness.BigEndian, True)
+            Me.MacAddressPort.SetBinaryData(Me.MacAddressPort.GetBinaryData(endianness), Braretix.Shared.Tools.Endianness.BigEndian, False)
 
             ' bt holds the user's values. The changes below only shape the output, and bt is
             ' written back before returning. The port was just reinterpreted as big-endian, so it
@@ -248,7 +248,11 @@ Namespace Configuration.Bacnet
                     ' The full 32-bit object identifier (Device type plus instance) is written.
                     ' SetBinaryData strips it back to the instance.
                     Dim id As New ObjectIdentifier(ObjectType.Device, CInt(Me.DeviceObjectInstance.Value))
-                    Me.DeviceObjectInstance.SetBinaryData(BitConverter.GetBytes(id.ToUInt32()), endianness, True)
+                    Dim idBytes As Byte() = BitConverter.GetBytes(id.ToUInt32())
+                    If BitConverter.IsLittleEndian = (endianness = Braretix.Shared.Tools.Endianness.BigEndian) Then
+                        Array.Reverse(idBytes)
+                    End If
+                    Me.DeviceObjectInstance.SetBinaryData(idBytes, endianness, False)
 
                 ' Address is emitted as stored.
                 Case BacnetRecipientType.Address
@@ -258,23 +262,23 @@ Namespace Configuration.Bacnet
                         ' Broadcasts go out as Address type with MAC length 0, and the network
                         ' number tells them apart: 0 for local, 65535 for global, and the stored
                         ' network for remote.
-                        Me.Network.SetBinaryData(BitConverter.GetBytes(CUShort(0)), endianness, True)
+                        Me.Network.SetBinaryData(BitConverter.GetBytes(CUShort(0)), endianness, False)
                     ElseIf (Me.Type.Value = BacnetRecipientType.GlobalBroadcast) Then
-                        Me.Network.SetBinaryData(BitConverter.GetBytes(CUShort(65535)), endianness, True)
+                        Me.Network.SetBinaryData(BitConverter.GetBytes(CUShort(65535)), endianness, False)
                     End If
 
                     'Push our Network value into the mac address array
-                    Me.Type.SetBinaryData(New Byte() {CByte(BacnetRecipientType.Address)}, endianness, True)
+                    Me.Type.SetBinaryData(New Byte() {CByte(BacnetRecipientType.Address)}, endianness, False)
                     ' A MAC length of 0 is what SetBinaryData uses to map the type back to a
                     ' broadcast.
-                    Me.MacAddressLength.SetBinaryData(BitConverter.GetBytes(CUShort(0)), endianness, True)
+                    Me.MacAddressLength.SetBinaryData(BitConverter.GetBytes(CUShort(0)), endianness, False)
             End Select
 
             'Write
             Dim retBuffer = MyBase.GetBinaryData(endianness)
 
             'Reset
-            MyBase.SetBinaryData(bt, endianness, True)
+            MyBase.SetBinaryData(bt, endianness, False)
 
             ' The encoded buffer is returned while the model keeps its original type and values.
             Return retBuffer
