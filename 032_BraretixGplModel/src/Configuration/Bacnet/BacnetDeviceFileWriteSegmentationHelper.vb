@@ -84,9 +84,9 @@ Public Class BacnetDeviceFileWriteSegmentationHelper
     End Function
 
     Public Function IsFileRequiringWriteSegmentation(ByVal [file] As DeviceFile) As Boolean
-        ' IsSegmentationRequired is evaluated first, so every write, even to other files, reads
-        ' the product revision and throws for an unsupported one.
-        Return IsSegmentationRequired AndAlso InternalFlashFileIds.Contains([file].ObjectIdentifier.InstanceId)
+        ' The file ID is checked first, so only writes to internal flash files read the product
+        ' revision and throw for an unsupported one.
+        Return InternalFlashFileIds.Contains([file].ObjectIdentifier.InstanceId) AndAlso IsSegmentationRequired
     End Function
 
     Public Sub WriteFile([file] As DeviceFile, startPosition As Integer, streamAccess As Boolean, data As Byte())
