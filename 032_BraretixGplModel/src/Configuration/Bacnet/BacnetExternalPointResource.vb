@@ -367,7 +367,7 @@ Public Class BacnetExternalPointResource
 #Region "Overriden Methods"
 
     Protected Overrides Sub InternalSetupResource()
-        Dim bacnetService As IBacnetService = CType(DevicePlatform.Device, INetworkObject).GetService(Of IBacnetService)()
+        Dim bacnetService As IBacnetService = If(DevicePlatform IsNot Nothing, CType(DevicePlatform.Device, INetworkObject).GetService(Of IBacnetService)(), Nothing)
 
         'If not a new resource or it may clear the somevalues of the BACnet module script -  Invariant Version - Not Reset by project import method
         If IsNew = False AndAlso UseCurrentDevice.Value = True AndAlso DevicePlatform IsNot Nothing AndAlso DeviceID.Value <> bacnetService.DeviceInstance AndAlso bacnetService.DeviceInstance >= 0 Then
