@@ -246,9 +246,13 @@ Namespace Configuration.Bacnet
 					Dim closeOutputResource As BacnetHardwareOutputResource = Nothing
 					Try
 						openOutputResource = DirectCast(bacnetFloatingOutput.Project.ResourceManager.CreateInactiveResource(GetType(BacnetHardwareOutputResource), OpenOutput.Value), BacnetHardwareOutputResource)
+					Catch ex As Exception
+						ErrorManager.LogMessage(ex.Message, "Floating resource", MessageSeverity.Medium)
+					End Try
+					Try
 						closeOutputResource = DirectCast(bacnetFloatingOutput.Project.ResourceManager.CreateInactiveResource(GetType(BacnetHardwareOutputResource), CloseOutput.Value), BacnetHardwareOutputResource)
 					Catch ex As Exception
-
+						ErrorManager.LogMessage(ex.Message, "Floating resource", MessageSeverity.Medium)
 					End Try
 
 					If openOutputResource IsNot Nothing AndAlso Not openOutputResource.Active Then
@@ -532,6 +536,7 @@ Namespace Configuration.Bacnet
 				'Again, the AddRelation method will pick the "offeset" of the resource it replace in order to set to configuration of the new resource.
 				'This cause AO enum to be transfered to resource enum... that we don't want here.
 				ResourceManager.AddRelation(Me, newOpenOutputResource, ResourceRelationshipType.SingleOwnership)
+				newOpenOutputResource.SetupResource()
 				CType(Me.TemporaryOpenOutput, BacnetObjectResource).CopyTo(newOpenOutputResource)
 				newOpenOutputResource.ObjectName.Value = TemporaryOpenOutput.ObjectName.Value
 				newOpenOutputResource.Name = TemporaryOpenOutput.ObjectName.Value
