@@ -255,7 +255,7 @@ Namespace Configuration.Bacnet
             ' its width. For example, length 2, offset 3 and index 5 give &H532, which is 1330.
             If DataType = GenericExtensionRegisterDataType.Bit OrElse DataType = GenericExtensionRegisterDataType.Update Then
                 'Handle bitfields 
-                For Each bitfieldInfo As GenericExtensionBitfieldInfo In m_RegisterResourceInfo.Bitfields
+                For Each bitfieldInfo As GenericExtensionBitfieldInfo In RegisterResourceInfo.Bitfields
                     If bitfieldInfo.Name.Equals(name) Then
                         Return (bitfieldInfo.Length And &HF) Or ((bitfieldInfo.Offset << 4) And &HF0) Or ((Me.Index << 8) And &HFF00)
                     End If
