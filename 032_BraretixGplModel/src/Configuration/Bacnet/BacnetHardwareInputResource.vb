@@ -1038,8 +1038,8 @@ Namespace Configuration.Bacnet
             ' The table and signal type are assigned before
             ' UpdateConfigurationAfterSignalTypeChanged because that call reads
             ' MaximumValueForSignalType for the linear and multilevel tables.
-            AssignLookupTableValue()
             AssignSignalTypeValue()
+            AssignLookupTableValue()
             ' False keeps a user-edited TransTable when only the interpretation changed. A
             ' TransTable is reset to linear values only when SignalType itself changes.
             UpdateConfigurationAfterSignalTypeChanged(False)
