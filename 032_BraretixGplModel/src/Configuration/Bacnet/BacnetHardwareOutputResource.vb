@@ -766,7 +766,7 @@ Namespace Configuration.Bacnet
 				' The result is the 1-based module number and 0 on the main device. "/" is
 				' floating-point division in VB, hence Math.Floor. With matrixStart 12 and 4
 				' outputs, index 14 gives 1 and index 17 gives 2.
-				If (index > matrixStart) Then
+				If (index >= matrixStart) Then
 					moduleNumber = CInt(Math.Floor((index - matrixStart) / extendedComponent.NumberOfOutputs) + 1)
 				End If
 			End If
