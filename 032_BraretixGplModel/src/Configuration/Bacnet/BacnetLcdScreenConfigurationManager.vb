@@ -28,7 +28,7 @@ Namespace Configuration.Bacnet
                 ' 16-bit value in the platform's default endianness. Other favorites use the base
                 ' layout.
                 favoritesStream.WriteByte(CType(Me.GetFavoriteType(favorite), Byte))
-                favoritesStream.Write(BinaryConverter.GetBytes(CType(favoriteResourceId, Short), Me.Platform.DefaultEndianness), 0, 2)
+                favoritesStream.Write(BinaryConverter.GetBytes(CLng(favoriteResourceId), 2, Me.Platform.DefaultEndianness), 0, 2)
 
                 Return
             End If
