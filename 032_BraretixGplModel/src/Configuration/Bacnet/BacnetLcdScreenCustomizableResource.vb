@@ -149,7 +149,7 @@ Public Class BacnetLcdScreenCustomizableResource
             'a group with the same name already exists in the config holder
             'remove the group info element
             ConfigHolder.FavoriteGroups.Remove(groupInfo)
-        Else
+        ElseIf groupInfo IsNot Nothing Then
             'rename the group info element
             groupInfo.GroupName = CStr(e.NewValue)
         End If
@@ -310,9 +310,9 @@ Public Class BacnetLcdScreenCustomizableResource
 
     Public Overrides Sub Cancel()
         If m_ConfigurationHolderBackup IsNot Nothing Then
-            ' The backup instance itself is restored, not a clone, so ConfigHolder and the backup
-            ' are one object until the next Save or InitChanges.
-            m_ConfigurationHolder = m_ConfigurationHolderBackup
+            ' A clone of the backup is restored, so later edits to ConfigHolder do not change
+            ' the backup.
+            m_ConfigurationHolder = m_ConfigurationHolderBackup.Clone()
         End If
         MyBase.Cancel()
     End Sub
