@@ -301,6 +301,16 @@ Namespace Configuration.Bacnet
 			For Each resource In ResourceManager.GetResources(Of BacnetLightAndSunblindModuleResource)(True)
 				Dim m = LightAndSunblindModuleManager.GetLightAndSunblindModule(CInt(resource.ModuleIdentifier.Value))
 
+				' An unknown identifier builds no children, so it adds no outputs.
+				If m Is Nothing Then
+					Continue For
+				End If
+
+				' Children of an incompatible model were built from the fallback definition.
+				If Not m.IsPlatformCompatible(DevicePlatform) Then
+					m = LightAndSunblindModuleManager.GetLightAndSunblindModule(-1)
+				End If
+
 				'light
 				numLightOutputs += m.LightOutputs.Count
 
@@ -312,6 +322,10 @@ Namespace Configuration.Bacnet
 					moduleInfo = m
 				End If
 			Next
+
+			If moduleInfo Is Nothing Then
+				Return
+			End If
 
 			'check light output
 			If DevicePlatform.GetMaximumNumberOfResource(GetType(BacnetLightOutputResource)) < numLightOutputs AndAlso moduleInfo.LightOutputs.Count > 0 Then
