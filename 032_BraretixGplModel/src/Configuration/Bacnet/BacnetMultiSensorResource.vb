@@ -294,6 +294,9 @@ Namespace Configuration.Bacnet
 
 
     Protected Overrides Sub OnFirstUserAdded(ByVal user As ResourceUserInfo)
+      GetTemperatureObjectResource().Visible.Value = True
+      GetIlluminanceObjectResource().Visible.Value = True
+      GetRemoteTemperatureObjectResource().Visible.Value = True
       If Me.Project IsNot Nothing AndAlso Me.DevicePlatform IsNot Nothing AndAlso Not Me.Project.ChangingDevicePlatform Then
         Me.ConfigureDeviceAsync(Me.DevicePlatform)
       Else
