@@ -222,8 +222,8 @@ Namespace Configuration.Bacnet
             MyBase.OnResourcePropertyChanged(e)
 
             ' The zone is reloaded only for a direct change of TimeZoneName. During
-            ' deserialization or an update, the stored DST fields are kept.
-            If Not Deserializing AndAlso Not InUpdate AndAlso e.Property Is TimeZoneName Then LoadTimeZone(Braretix.Shared.Tools.TimeZoneInfo.FromStandardName(TimeZoneName.Value))
+            ' deserialization, an update or a read from the device, the stored DST fields are kept.
+            If Not Deserializing AndAlso Not InUpdate AndAlso Not _readingFromDevice AndAlso e.Property Is TimeZoneName Then LoadTimeZone(Braretix.Shared.Tools.TimeZoneInfo.FromStandardName(TimeZoneName.Value))
 
         End Sub
 
@@ -231,14 +231,21 @@ Namespace Configuration.Bacnet
 
 #Region " Overriden public sub: ReadConfigurationFromDevice "
 
+        <NonSerialized>
+        Private _readingFromDevice As Boolean
+
         Public Overrides Sub ReadConfigurationFromDevice(platform As Platforms.Platform)
 
             MyBase.ReadConfigurationFromDevice(platform)
 
-            ' Assigning the name passes through OnResourcePropertyChanged. Unless Deserializing or
-            ' InUpdate is set, that reloads every DST field from the matched zone, replacing the
-            ' values just read.
-            TimeZoneName.Value = GetTimeZoneName()
+            ' Assigning the name passes through OnResourcePropertyChanged. The flag keeps that
+            ' from reloading the DST fields, so the values just read are kept.
+            _readingFromDevice = True
+            Try
+                TimeZoneName.Value = GetTimeZoneName()
+            Finally
+                _readingFromDevice = False
+            End Try
 
         End Sub
 
