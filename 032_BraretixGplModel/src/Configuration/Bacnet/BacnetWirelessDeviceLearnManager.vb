@@ -62,6 +62,7 @@ Namespace Configuration.Bacnet
         End Sub
 
         Public Sub StartLearnMode() Implements IEnOceanDeviceLearnManager.StartLearnMode
+            Dim lMonitorStarted As Boolean = False
             Try
                 ' Restarting while active first sends the stop command and drops the old monitor.
                 If m_LearnModeActive Then
@@ -79,6 +80,7 @@ Namespace Configuration.Bacnet
 
                 ' begin monitoring
                 m_Monitor.Start()
+                lMonitorStarted = True
 
                 ' send the command "start enocean learn" (= 0xFF)
                 Dim requestData(4) As Byte
@@ -96,6 +98,10 @@ Namespace Configuration.Bacnet
             Catch ex As Exception
                 ' Errors are only logged, so the caller cannot tell whether learn mode started.
                 ErrorManager.LogError(ex, "Unable to send the start Learn command to the device. The error was: ")
+                If lMonitorStarted AndAlso Not m_LearnModeActive AndAlso m_Monitor IsNot Nothing Then
+                    m_Monitor.Stop()
+                    m_Monitor = Nothing
+                End If
             End Try
         End Sub
 
