@@ -101,6 +101,10 @@ Namespace Configuration.Bacnet
         AddHandler m_Monitor.PrivateTransferMessageReceived, AddressOf OnPrivateTransferMessageReceived
       Catch ex As Exception
         ErrorManager.LogError(ex, "Unable to send the start Learn command to the device. The error was: ")
+        If Not m_LearnModeActive AndAlso m_Monitor IsNot Nothing Then
+          m_Monitor.Stop()
+          m_Monitor = Nothing
+        End If
       End Try
     End Sub
 
