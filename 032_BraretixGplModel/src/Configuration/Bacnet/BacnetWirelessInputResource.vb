@@ -1063,7 +1063,8 @@ Namespace Configuration.Bacnet
                 If Not wirelessInputRes Is Me Then
                     If wirelessInputRes.Properties.Contains(prop.Name) AndAlso wirelessInputRes.Properties.Item(prop.Name).Value <> BacnetWirelessInputResource.InvalidEnumID Then
                         Dim wirelessInputName As String = CType(prop.ResourceOwner, BacnetWirelessInputResource).InputResourceInfo.Name
-                        If String.Equals(CType(wirelessInputRes, BacnetWirelessInputResource).InputResourceInfo.Name, wirelessInputName, StringComparison.InvariantCultureIgnoreCase) Then
+                        Dim otherInputInfo As EnOceanDeviceInputInfo = CType(wirelessInputRes, BacnetWirelessInputResource).InputResourceInfo
+                        If otherInputInfo IsNot Nothing AndAlso String.Equals(otherInputInfo.Name, wirelessInputName, StringComparison.InvariantCultureIgnoreCase) Then
                             Return CInt(wirelessInputRes.Properties.Item(prop.Name).Value)
                         End If
                     End If
