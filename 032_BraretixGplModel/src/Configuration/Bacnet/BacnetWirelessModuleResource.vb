@@ -261,12 +261,12 @@ Namespace Configuration.Bacnet
 
             Dim attribute = CType(System.Attribute.GetCustomAttribute(Me.GetType(), GetType(DescriptionAttribute), False), DescriptionAttribute)
 
-            For Each relation In GetRelationsAsSource(GetType(BacnetWirelessInputResource))
+            For Each relation In CType(resource, BacnetWirelessModuleResource).GetRelationsAsSource(GetType(BacnetWirelessInputResource))
                 Dim input = CType(relation.ToResource, BacnetWirelessInputResource)
                 ' This matches names in the default form with any index, ignoring case. For
                 ' example, with a target index of 4, "Wireless Sensor 3 Temperature" becomes
                 ' "Wireless Sensor 5 Temperature". Names the user has changed are left alone.
-                Dim pattern = $"^{attribute.Description} {"\d+"} {input.CustomInputName.Value}$"
+                Dim pattern = $"^{Regex.Escape(attribute.Description)} {"\d+"} {Regex.Escape(input.CustomInputName.Value)}$"
                 If Regex.IsMatch(input.ObjectName.Value, pattern, RegexOptions.IgnoreCase Or RegexOptions.CultureInvariant) Then
                     input.ObjectName.Value = $"{attribute.Description} {resource.Index + 1} {input.CustomInputName.Value}"
                     input.ObjectName.Save()
