@@ -389,8 +389,8 @@ Namespace Configuration.Bacnet
             ' The defaults are formatted with "r" so that Double.Parse gets back exactly
             ' Double.MinValue and Double.MaxValue. The general format rounds them to 15 digits,
             ' which overflows when parsed on .NET Framework.
-            m_MinimumValue = Double.Parse(XmlTools.GetAttributeValue("minValue", node, Double.MinValue.ToString("r")))
-            m_MaximumValue = Double.Parse(XmlTools.GetAttributeValue("maxValue", node, Double.MaxValue.ToString("r")))
+            m_MinimumValue = Double.Parse(XmlTools.GetAttributeValue("minValue", node, Double.MinValue.ToString("r", CultureInfo.InvariantCulture)), CultureInfo.InvariantCulture)
+            m_MaximumValue = Double.Parse(XmlTools.GetAttributeValue("maxValue", node, Double.MaxValue.ToString("r", CultureInfo.InvariantCulture)), CultureInfo.InvariantCulture)
             m_RepeatNode = XmlTools.GetAttributeValue("repeat", node, String.Empty)
             ' Without a value attribute, DefaultValue is Nothing, and ConfigureResourceProperties
             ' then leaves the bound property's value untouched.
