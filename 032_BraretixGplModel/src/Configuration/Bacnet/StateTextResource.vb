@@ -221,7 +221,7 @@ Namespace Configuration.Bacnet
                 If (Me.Sat.Elements.Count >= satMaximumCount) Then Return
 
                 Dim satEntry As New StateTextSatEntryProperty(Me.Sat, "Entry #" & Me.Sat.Elements.Count)
-                satEntry.NumberOfStrings.Value = en.Members.Count
+                satEntry.NumberOfStrings.Value = Math.Min(en.Members.Count, Math.Max(0, stringsMaximumCount - Me.Strings.Elements.Count))
                 ' Offsets follow list order; with two members in the first enumeration, the second
                 ' one's strings start at offset 2.
                 satEntry.StringOffset.Value = Me.Strings.Elements.Count
@@ -230,8 +230,8 @@ Namespace Configuration.Bacnet
                 Me.Sat.Add(satEntry)
 
                 For Each member As IEnumerationMember In en.Members
-                    ' Stops copying strings at the device limit, but the entry already records the
-                    ' full member count.
+                    ' Stops copying strings at the device limit; the entry records only the strings
+                    ' that fit.
                     If (Me.Strings.Elements.Count >= stringsMaximumCount) Then Exit For
 
                     Dim strProp As New StringProperty(Me.Strings, "String #" & Me.Strings.Elements.Count, 16)
