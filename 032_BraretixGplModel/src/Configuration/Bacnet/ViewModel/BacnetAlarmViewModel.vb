@@ -174,7 +174,9 @@ Namespace Configuration.Bacnet.ViewModel
 
       ' Resource is cached in m_Resource, so RemoveHandlers detaches from the same instance these
       ' handlers were attached to.
-      AddHandler Resource.PropertyChanged, AddressOf OnModelResourcePropertyChanged
+      If Resource IsNot Nothing Then
+        AddHandler Resource.PropertyChanged, AddressOf OnModelResourcePropertyChanged
+      End If
 
       AddHandler ViewModelManager.Project.ResourceManager.ResourceAdded, AddressOf OnResourceChangeded
       AddHandler ViewModelManager.Project.ResourceManager.ResourceRemoved, AddressOf OnResourceChangeded
@@ -186,7 +188,9 @@ Namespace Configuration.Bacnet.ViewModel
     ''' </summary>
     Private Sub RemoveHandlers()
 
-      RemoveHandler Resource.PropertyChanged, AddressOf OnModelResourcePropertyChanged
+      If Resource IsNot Nothing Then
+        RemoveHandler Resource.PropertyChanged, AddressOf OnModelResourcePropertyChanged
+      End If
 
       RemoveHandler ViewModelManager.Project.ResourceManager.ResourceAdded, AddressOf OnResourceChangeded
       RemoveHandler ViewModelManager.Project.ResourceManager.ResourceRemoved, AddressOf OnResourceChangeded
