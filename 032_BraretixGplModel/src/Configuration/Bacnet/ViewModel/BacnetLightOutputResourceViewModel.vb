@@ -411,7 +411,7 @@ Namespace Configuration.Bacnet.ViewModel
         End Sub
 
         Protected Overrides Sub Dispose(disposing As Boolean)
-            If TypeOf ModelResource Is BacnetLightOutputResource Then
+            If m_ObjectResource IsNot Nothing Then
                 RemoveHandler m_ObjectResource.ObjectUnit.ValueChanged, AddressOf OnObjectUnitChanged
             End If
 
