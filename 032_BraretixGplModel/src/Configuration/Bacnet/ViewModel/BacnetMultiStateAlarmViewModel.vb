@@ -52,9 +52,9 @@ Namespace Configuration.Bacnet.ViewModel
         ''' be converted leaves enumValue at 0.
         ''' </summary>
         Private Sub OnModelPropertyValueChanged(viewProp As ObjectProperty, modelProp As ObjectProperty)
-            Dim enumValue As Integer
+            Dim enumValue As UInteger
             Try
-                enumValue = CInt(Convert.ToUInt32(modelProp.Value))
+                enumValue = Convert.ToUInt32(modelProp.Value)
             Catch ex As Exception
             End Try
             viewProp.FastSetValue(BacnetFaultAndAlarmStatesHelper.FormatEnumStateNames(DirectCast(DirectCast(ModelObject, BacnetAlarmParametersProperty).Owner, IEnumerationResource).Enumeration, CUInt(enumValue)))
