@@ -169,7 +169,9 @@ Public Class BacnetMultiStateWirelessInputResourceViewModel
     End Function
 
     Public Sub UpdateEnumeration() Implements IEnumerationEditable.UpdateEnumeration
-        DefaultValue.AddAttribute(New CustomEnumProviderAttribute(NameOf(OnQueryDefaultValueMembers), False, True))
+        If DefaultValue IsNot Nothing Then
+            DefaultValue.AddAttribute(New CustomEnumProviderAttribute(NameOf(OnQueryDefaultValueMembers), False, True))
+        End If
     End Sub
 
     Public Function EnumerationMode() As EnumerationMode Implements IEnumerationEditable.EnumerationMode
