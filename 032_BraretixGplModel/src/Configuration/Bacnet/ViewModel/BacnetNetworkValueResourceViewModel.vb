@@ -53,7 +53,7 @@ Namespace Configuration.Bacnet.ViewModel
         ''' Single holds every integer up to 16777216 exactly, so device instances in this range
         ''' survive the Single-to-Double widening used for the DeviceObjects key.
         ''' </summary>
-        <Category("Target Selection"), DisplayName("Device instance"), Range(0, 4194304)>
+        <Category("Target Selection"), DisplayName("Device instance"), Range(0, 4194303)>
         Public ReadOnly Property DeviceID As GenericProperty(Of Single)
             Get
                 Return Properties("DeviceID")
@@ -266,7 +266,7 @@ Namespace Configuration.Bacnet.ViewModel
             If (Not String.IsNullOrEmpty(deviceName)) AndAlso (network IsNot Nothing) Then
                 ' Look if there is a device connected on the network that has the name
                 For Each dev As IDevice In network.Devices
-                    If dev.Path.Equals(deviceName) Then
+                    If dev.Path.Equals(deviceName) AndAlso dev.GetService(Of IBacnetService)() IsNot Nothing Then
                         foundDeviceInstance = dev.GetService(Of IBacnetService).DeviceInstance
                         Exit For
                     End If
@@ -278,7 +278,7 @@ Namespace Configuration.Bacnet.ViewModel
                     ' and a later device with the same path overwrites the instance found here.
                     For Each f As DeviceFolder In network.DeviceFolders
                         For Each dev As IDevice In f.Devices
-                            If dev.Path.Equals(deviceName) Then
+                            If dev.Path.Equals(deviceName) AndAlso dev.GetService(Of IBacnetService)() IsNot Nothing Then
                                 foundDeviceInstance = dev.GetService(Of IBacnetService).DeviceInstance
                                 Exit For
                             End If
