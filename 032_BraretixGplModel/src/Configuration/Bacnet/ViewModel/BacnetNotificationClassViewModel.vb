@@ -385,7 +385,7 @@ Namespace Configuration.Bacnet.ViewModel
         End Sub
 
         Private Sub OnViewNotificationTypeValueChanged(viewProp As ObjectProperty, modelProp As ObjectProperty)
-            modelProp.FastSetValue(modelProp.Value = BacnetNotificationType.Unconfirmed)
+            modelProp.FastSetValue(CType(viewProp.Value, BacnetNotificationType) = BacnetNotificationType.Confirmed)
         End Sub
 
         ''' <summary>
