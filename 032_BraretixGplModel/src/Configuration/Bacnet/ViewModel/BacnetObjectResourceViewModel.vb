@@ -142,7 +142,7 @@ Namespace Configuration.Bacnet.ViewModel
                 ' and cleared from Alarm before a new one is built.
                 If m_AlarmProperty IsNot Nothing Then
                     Dim currentAlarm As BacnetAlarmViewModel = CType(ViewModelManager.GetViewModelObject(m_AlarmProperty, False), BacnetAlarmViewModel)
-                    If currentAlarm Is m_AlarmProperty Then
+                    If currentAlarm IsNot Nothing AndAlso alarmProp Is m_AlarmProperty Then
                         currentAlarm.ReinitializeValues()
                         Return
                     Else
