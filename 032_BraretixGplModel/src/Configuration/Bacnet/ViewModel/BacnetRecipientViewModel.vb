@@ -217,7 +217,7 @@ Public Class BacnetRecipientViewModel
 
         Select Case True
             Case viewProperty.Name.Equals(NameOf(AddressType))
-                viewProperty.FastSetValue(If(CInt(modelProperty.Value) > 1, BacnetRecipientAddressType.MSTP, BacnetRecipientAddressType.IP))
+                viewProperty.FastSetValue(If(CInt(modelProperty.Value) = 1, BacnetRecipientAddressType.MSTP, BacnetRecipientAddressType.IP))
 
             Case viewProperty.Name.Equals(NameOf(IPAddress))
                 ' Needs at least four MAC elements. CByte throws if an element is outside 0 to
