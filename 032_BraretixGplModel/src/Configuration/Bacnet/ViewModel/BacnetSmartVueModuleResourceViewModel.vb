@@ -277,7 +277,7 @@ Namespace Configuration.Bacnet.ViewModel
 
     Public Overrides ReadOnly Property ObjectType As Braretix.Network.Data.Bacnet.ObjectType
       Get
-        Return Network.Data.Bacnet.ObjectType.Calendar
+        Return Network.Data.Bacnet.ObjectType.Schedule
       End Get
     End Property
 
