@@ -134,13 +134,15 @@ Namespace Configuration.Bacnet.ViewModel
 
             End If
 
-            CovPeriod.FreezeUnits = True
-            CovMinSendTime.FreezeUnits = True
-            CovIncrement.FreezeUnits = True
+            If Properties.Contains("CovPeriod") Then
+                CovPeriod.FreezeUnits = True
+                CovMinSendTime.FreezeUnits = True
+                CovIncrement.FreezeUnits = True
 
-            ' Runs after the properties are registered, because UpdateUnits reads ObjectUnit and
-            ' sets CovIncrement's base unit.
-            Me.UpdateUnits()
+                ' Runs after the properties are registered, because UpdateUnits reads ObjectUnit and
+                ' sets CovIncrement's base unit.
+                Me.UpdateUnits()
+            End If
 
         End Sub
 
