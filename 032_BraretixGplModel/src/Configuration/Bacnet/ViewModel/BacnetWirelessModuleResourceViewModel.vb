@@ -215,9 +215,11 @@ Namespace Configuration.Bacnet.ViewModel
             Dim enumMembers As New List(Of PropertyEnumMember)
 
             ' Produces one drop-down member per profile entry, keyed by its numeric value.
-            For Each id As Double In Me.m_EnumerationValues.Keys
-                enumMembers.Add(New PropertyEnumMember(id, Me.m_EnumerationValues(id)))
-            Next
+            If Me.m_EnumerationValues IsNot Nothing Then
+                For Each id As Double In Me.m_EnumerationValues.Keys
+                    enumMembers.Add(New PropertyEnumMember(id, Me.m_EnumerationValues(id)))
+                Next
+            End If
 
             Return enumMembers
         End Function
