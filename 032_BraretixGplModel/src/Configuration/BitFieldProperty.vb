@@ -172,12 +172,12 @@ Public Class BitFieldProperty
 	''' </summary>
 	Public Function GetBitMask(bit As BooleanProperty) As UInteger
 		Dim idx As Integer = Bits.IndexOf(bit)
-		' A bit not owned by this field gives an empty mask.
-		If idx = -1 Then
+		' A bit not owned by this field, or one beyond the 32 bits of the mask, gives an empty mask.
+		If idx = -1 OrElse idx > 31 Then
 			Return CType(0, UInteger)
 		End If
 		' For example, the bit at index 5 gives 32.
-		Return CType(CInt(1) << idx, UInteger)
+		Return CUInt(1) << idx
 	End Function
 	Public Overrides Function GetPropertyName(prop As ObjectProperty) As String
 		If prop.Name = "Value" Then
