@@ -174,13 +174,13 @@ Namespace Configuration.Common.BLE
 
     ''' <summary>
     ''' Upper bound, in bytes, on a collection's serialized elements for each prefix size: None
-    ''' allows 512, Small 256 and Large 510. Prefix and elements together stay within 512 bytes for
+    ''' allows 512, Small 255 and Large 510. Prefix and elements together stay within 512 bytes for
     ''' None and Large.
     ''' </summary>
     Public Shared Function GetElementsMaxBinarySize(ByVal representation As BLEBinaryCollectionSizeRepresentation) As Integer
       Select Case representation
         Case BLEBinaryCollectionSizeRepresentation.None : Return 512
-        Case BLEBinaryCollectionSizeRepresentation.Small : Return 256
+        Case BLEBinaryCollectionSizeRepresentation.Small : Return 255
         Case BLEBinaryCollectionSizeRepresentation.Large : Return 510
         Case Else : Throw New ArgumentException(String.Format("Unknown representation of: {0}", representation.ToString), "representation")
       End Select
@@ -190,7 +190,7 @@ Namespace Configuration.Common.BLE
       Dim maxElementsSize As Integer = GetElementsMaxBinarySize(representation)
 
       ' The limit is checked before anything is written, so an oversized collection leaves the
-      ' stream untouched. For example, 300 bytes of elements with Small (limit 256) throws here.
+      ' stream untouched. For example, 300 bytes of elements with Small (limit 255) throws here.
       If elementsSize > maxElementsSize Then
         Throw New ArgumentException(String.Format("Collection elements size of {0} exceeds the {1} bytes limit.", elementsSize, maxElementsSize))
       End If
