@@ -87,6 +87,16 @@ Namespace Configuration.Common.Dynamic
 			MyBase.SetObjectData(info)
 			Me.m_Assemblies = CType(info.GetValue("Assemblies", GetType([Shared].Collections.PowerList(Of Assembly))), [Shared].Collections.PowerList(Of Assembly))
 			Me.m_Files = CType(info.GetValue("Files", GetType([Shared].Collections.PowerList(Of DynamicObjectsFile))), [Shared].Collections.PowerList(Of DynamicObjectsFile))
+			If Me.m_Assemblies IsNot Nothing Then
+				For Each asm As Assembly In Me.m_Assemblies
+					asm.SetHolder(Me)
+				Next
+			End If
+			If Me.m_Files IsNot Nothing Then
+				For Each file As DynamicObjectsFile In Me.m_Files
+					file.SetHolder(Me)
+				Next
+			End If
 		End Sub
 
 		Private Sub OnAssembliesInserted(ByVal sender As Object, ByVal e As [Shared].Collections.PowerListEventArgs(Of Assembly)) Handles m_Assemblies.Inserted
