@@ -28,9 +28,9 @@ Namespace Configuration.Common.Dynamic
 		End Sub
 
 		Public Function GetResource(ByVal type As Type, ByVal index As Integer) As ResourceUsageInfo
-			' Returns Nothing only when no Snippet property exists. Otherwise the lookup goes to
-			' the snippet's resources.
-			If Me.Snippet Is Nothing Then
+			' Returns Nothing when no Snippet property exists or it holds no value. Otherwise the
+			' lookup goes to the snippet's resources.
+			If Me.Snippet Is Nothing OrElse Me.Snippet.Value Is Nothing Then
 				Return Nothing
 			End If
 
