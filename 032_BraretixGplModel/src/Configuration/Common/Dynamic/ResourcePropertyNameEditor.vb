@@ -23,7 +23,7 @@ Namespace Configuration.Common.Dynamic
 		End Property
 
 		Public Overloads Overrides Function GetEditStyle(ByVal context As System.ComponentModel.ITypeDescriptorContext) As System.Drawing.Design.UITypeEditorEditStyle
-			Return UITypeEditorEditStyle.Modal
+			Return UITypeEditorEditStyle.DropDown
 		End Function
 
 		Public Overloads Overrides Function EditValue(ByVal context As System.ComponentModel.ITypeDescriptorContext, ByVal provider As System.IServiceProvider, ByVal value As Object) As Object
