@@ -91,6 +91,11 @@ Namespace Configuration.Common.Dynamic
 				Return
 			End If
 
+			If propertyNameParts.Length < 2 Then
+				output.MainOutput.Errors.Add(New DynamicConfigCompilationError(String.Format("Unable to find the property '{0}'.", Me.PropertyName.Value), Me, Compilation.ErrorSeverity.Critical))
+				Return
+			End If
+
 			Dim resource As BinaryConfigurableResource = DirectCast(entry.CreateResource(output.MainOutput.Platform), BinaryConfigurableResource)
 
 			'create and add a command to go to the offset where we need to write
