@@ -341,8 +341,8 @@ Namespace Configuration.Common
 			Me.m_BoundProperty = XmlTools.GetAttributeValue("bindTo", node, String.Empty)
 			Me.m_UnitId = Int32.Parse(XmlTools.GetAttributeValue("unitId", node, EngineeringUnits.NoUnits))
 			' Absent bounds default to the full Double range.
-			Me.m_MinimumValue = Double.Parse(XmlTools.GetAttributeValue("minValue", node, Double.MinValue.ToString("r")) )
-			Me.m_MaximumValue = Double.Parse(XmlTools.GetAttributeValue("maxValue", node, Double.MaxValue.ToString("r")) )
+			Me.m_MinimumValue = Double.Parse(XmlTools.GetAttributeValue("minValue", node, Double.MinValue.ToString("r", System.Globalization.CultureInfo.InvariantCulture)), System.Globalization.CultureInfo.InvariantCulture)
+			Me.m_MaximumValue = Double.Parse(XmlTools.GetAttributeValue("maxValue", node, Double.MaxValue.ToString("r", System.Globalization.CultureInfo.InvariantCulture)), System.Globalization.CultureInfo.InvariantCulture)
 			Me.m_RepeatNode = XmlTools.GetAttributeValue("repeat", node, String.Empty)
 			Me.m_DefaultValue = XmlTools.GetAttributeValue("value", node, nothing)
 			Me.m_IsSyncWithProjectUnit =  XmlTools.GetAttributeValue("syncUnitWithProject", node, false)
