@@ -392,7 +392,7 @@ Namespace Configuration.Common
 
                 '-- Point 7: Align of "3 by 4": write "0" byte until ((File Size - 8) % 4 = 3).
                 Dim padding As Integer = CInt(3 - (m.Length - 8) Mod 4)
-                For b = 0 To padding
+                For b = 1 To padding
                     m.WriteByte(0)
                 Next
 
