@@ -88,6 +88,8 @@ Namespace Configuration.Common
             Dim br = New System.Drawing.SolidBrush(color)
             ' fill Rectangle 
             gr.FillRectangle(br, rect)
+            br.Dispose()
+            gr.Dispose()
             Return img
         End Function
 #End Region
