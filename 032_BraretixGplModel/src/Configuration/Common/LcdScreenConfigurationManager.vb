@@ -55,6 +55,8 @@ Namespace Configuration.Common
                     step_(Me, stream)
                 Next
 
+                OnCompilationFinished()
+
                 Return stream.ToArray()
             End Using
         End Function
