@@ -311,8 +311,11 @@ Public Class LcdScreenCustomizableConfigHolder
             SerializationTools.TryGetElementInSerializationInfo(info, "AboutPageImage", imgByteArray)
             If imgByteArray IsNot Nothing AndAlso imgByteArray.Length > 0 Then
                 imgStream.Write(imgByteArray, 0, imgByteArray.Length)
+                imgStream.Position = 0
                 Try
-                    m_AboutPageImage = CType(Image.FromStream(imgStream), Bitmap)
+                    Using img As Image = Image.FromStream(imgStream)
+                        m_AboutPageImage = New Bitmap(img)
+                    End Using
                 Catch ex As Exception
                     ErrorManager.LogMessage("Unable to load the LCD about image from the project. The data is invalid.", _
                                                       "LCD Image File Loading Error", MessageSeverity.Warning)
@@ -560,7 +563,8 @@ Public Class LcdScreenCustomizableConfigHolder
     End Function
 
     Private Function IsDifferentFavoritesGroups(ByVal other As List(Of LcdScreenFavoriteGroupInfo)) As Boolean
-        ' Assume collections are the same size
+        ' Collections of different sizes are different
+        If Me.FavoriteGroups.Count <> other.Count Then Return True
         For i As Integer = 0 To Me.FavoriteGroups.Count - 1
             If Not String.Equals(Me.FavoriteGroups(i).GetFormattedFavoriteString, other(i).GetFormattedFavoriteString) Then Return True
         Next
