@@ -181,7 +181,7 @@ Namespace Configuration.Common
             ' inside a removed Element are not evaluated.
             Dim nodes As XmlNodeList = document.SelectNodes(String.Format("descendant::Element[@filter]"))
             If (nodes IsNot Nothing) Then
-                For Each element As XmlElement In nodes
+                For Each element As XmlElement In nodes.Cast(Of XmlElement)().ToList()
                     If (Not IsNodeSupported(element, supportedFilters)) Then
                         element.ParentNode.RemoveChild(element)
                     End If
@@ -190,7 +190,7 @@ Namespace Configuration.Common
 
             nodes = document.SelectNodes(String.Format("descendant::Text[@filter]"))
             If (nodes IsNot Nothing) Then
-                For Each element As XmlElement In nodes
+                For Each element As XmlElement In nodes.Cast(Of XmlElement)().ToList()
                     If (Not IsNodeSupported(element, supportedFilters)) Then
                         element.ParentNode.RemoveChild(element)
                     End If
