@@ -188,7 +188,7 @@ Namespace Configuration.Common
 					' The date attribute must match this exact pattern or ParseExact throws. It is
 					' read as UTC and converted to local time, so 12:00:00 is shown as 14:00:00 at
 					' UTC+2.
-					Dim modifiedDate As Date = Date.ParseExact([Shared].Xml.XmlTools.GetAttributeValue("date", Me.m_Document.SelectSingleNode(node)), "yyyy-MM-dd HH:mm:ss", Nothing)
+					Dim modifiedDate As Date = Date.ParseExact([Shared].Xml.XmlTools.GetAttributeValue("date", Me.m_Document.SelectSingleNode(node)), "yyyy-MM-dd HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture)
 					Dim isModifiedDateUTC As Date = New Date(modifiedDate.Ticks, DateTimeKind.Utc)
 					Me.m_DateModified = isModifiedDateUTC.ToLocalTime()
 				End If
