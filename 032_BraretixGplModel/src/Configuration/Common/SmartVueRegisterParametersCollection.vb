@@ -98,7 +98,9 @@ Namespace Configuration.Common
         End Sub
 
         Private Function ICollectionOfResourceInterface_Remove(item As ISmartVueRegisterParameters) As Boolean Implements ICollection(Of ISmartVueRegisterParameters).Remove
+            Dim found As Boolean = Me.IListOfResourceInterface_Contains(item)
             Me.Remove(item)
+            Return found
         End Function
 
 #End Region
