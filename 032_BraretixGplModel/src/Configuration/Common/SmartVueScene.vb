@@ -1423,7 +1423,9 @@ Namespace Configuration.Common
     Private Sub ChildScenes_Removed(ByVal sender As Object, ByVal e As PowerListEventArgs(Of SmartVueScene)) Handles m_ChildrenScenes.Removed
       ' The manager is told before the child is detached, while the child still has its parent and
       ' manager.
-      m_SceneManager.NotifySceneRemoved(e.Element)
+      If Not m_SceneManager Is Nothing Then
+        m_SceneManager.NotifySceneRemoved(e.Element)
+      End If
       e.Element.SetParentScene(Nothing)
       e.Element.SetSceneManager(Nothing)
     End Sub
