@@ -1065,7 +1065,7 @@ Public Class SmartVueSceneManager
 
 #Region "General Condition Functions"
     Public Function CanAddNewCondition(ByRef message As String) As Boolean
-        If m_Conditions.Count >= MaximumStringLength Then
+        If m_Conditions.Count >= MaximumNumberOfConditions Then
             message = String.Format("The system cannot allow more than {0} conditions.", MaximumNumberOfConditions)
             Return False
         End If
