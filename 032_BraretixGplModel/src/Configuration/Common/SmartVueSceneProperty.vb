@@ -273,7 +273,7 @@ Namespace Configuration.Common
                 Return (Condition.Bits(1).Value <> 0)
             End Get
             Set(value As Boolean)
-                Condition.Bits(1).Value = Convert.ToInt32(Not value)
+                Condition.Bits(1).Value = Convert.ToInt32(value)
             End Set
         End Property
 
