@@ -98,7 +98,9 @@ Namespace Configuration.Common
         End Sub
 
         Private Function ICollectionOfResourceInterface_Remove(item As ObjectProperty) As Boolean Implements ICollection(Of ObjectProperty).Remove
+            Dim found As Boolean = Me.Elements.Contains(item)
             Me.Remove(item)
+            Return found
         End Function
 
 #End Region
