@@ -71,14 +71,19 @@ Namespace Configuration.Common.Variables
 
       SyncLock Me
         If m_Disposed Then Throw New ObjectDisposedException("BacnetVariableSubscriptionManager")
-        ' Start does nothing while a poller exists and throws after Dispose.
-        If m_PollerTask Is Nothing Then
+        ' Start does nothing while a poller is running and throws after Dispose.
+        If m_PollerTask Is Nothing OrElse m_PollerTask.IsCompleted Then
+          If m_PollerCancellationTokenSource IsNot Nothing Then m_PollerCancellationTokenSource.Dispose()
           m_PollerCancellationTokenSource = New Threading.CancellationTokenSource
           m_PollerCancellationToken = m_PollerCancellationTokenSource.Token
           m_PollerTask = System.Threading.Tasks.Task.Run(AddressOf RunPoller, m_PollerCancellationToken)
           ' The continuation has no options, so it runs after cancellation or a fault too, which
           ' lets Start create a new poller.
-          m_PollerTask.ContinueWith(AddressOf PollerTasksCompletedSuccessfully)
+          m_PollerTask.ContinueWith(Sub(t As System.Threading.Tasks.Task)
+                                      SyncLock Me
+                                        If m_PollerTask Is t Then PollerTasksCompletedSuccessfully()
+                                      End SyncLock
+                                    End Sub)
         End If
       End SyncLock
 
