@@ -288,8 +288,8 @@ Namespace Configuration.Common.Variables
             Dim state As PropertyOperationState = Nothing
             If action = AttributeAction.Assign Then
                 ' The priority matters only for PresentValue writes, so it is AutoSet when the
-                ' variable is read-only and targets another property.
-                If [ReadOnly].Value AndAlso Target.Value.PropertyIdentifier.Value <> PropertyIdentifier.PresentValue Then
+                ' variable is read-only or targets another property.
+                If [ReadOnly].Value OrElse Target.Value.PropertyIdentifier.Value <> PropertyIdentifier.PresentValue Then
                     state = PropertyOperationState.AutoSet
                 End If
             End If
