@@ -284,8 +284,11 @@ Namespace Configuration.Common.ViewModel
                 ' root events that really changed the value are copied.
                 If e.RootEvent.ValueChanged AndAlso Not m_Manual Then
                     m_Manual = True
-                    Me.Name.Value = CType(e.NewValue, String)
-                    m_Manual = False
+                    Try
+                        Me.Name.Value = CType(e.NewValue, String)
+                    Finally
+                        m_Manual = False
+                    End Try
                 End If
             Finally
                 ' Runs in Finally, so the change is reported even if copying the name throws.
