@@ -200,7 +200,7 @@ Namespace Configuration.Common.ViewModel
                 FastSetValue(m_ModelProperty, m_ViewProperty)
             Else
                 Dim flags As BindingFlags = BindingFlags.Instance Or BindingFlags.Public Or BindingFlags.NonPublic Or BindingFlags.FlattenHierarchy
-                Dim method = Me.Owner.GetType().GetMethod(Me.MethodeModelToView, flags)
+                Dim method = FindMethod(Me.Owner.GetType(), Me.MethodeModelToView, flags)
                 Try
                     method.Invoke(Me.Owner, New Object() {Me.ViewProperty, Me.ModelProperty})
                 Catch exp As TargetInvocationException
@@ -224,6 +224,15 @@ Namespace Configuration.Common.ViewModel
                 End Try
             End If
         End Sub
+
+        Private Shared Function FindMethod(ByVal type As Type, ByVal name As String, ByVal flags As BindingFlags) As MethodInfo
+            Dim method As MethodInfo = Nothing
+            While method Is Nothing AndAlso type IsNot Nothing
+                method = type.GetMethod(name, flags Or BindingFlags.DeclaredOnly)
+                type = type.BaseType
+            End While
+            Return method
+        End Function
 
         ''' <summary>
         ''' A value is copied only when a side has no units or both use the same measurement system;
