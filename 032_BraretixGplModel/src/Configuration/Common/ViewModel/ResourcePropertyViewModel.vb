@@ -39,9 +39,9 @@ Namespace Configuration.Common.ViewModel
             Dim restorePoint As ObjectPropertyBindingRestorePoint = Nothing
             Dim resource As AdvancedConfigurableResource
 
-            ' The project is reached through the direct owning resource. A property with no owner,
-            ' or an owner with no project, is rebuilt without restoring bindings.
-            resource = CType(Me.ModelObject, ResourceProperty).ResourceOwner
+            ' The project is reached through the owning resource found along the owner chain. A property
+            ' with no owning resource, or a resource with no project, is rebuilt without restoring bindings.
+            resource = GetResource(CType(Me.ModelObject, IOwnedObject))
             If (resource IsNot Nothing AndAlso resource.Project IsNot Nothing) Then
                 helper = New ProjectBindingRestorationHelper(resource.Project)
                 restorePoint = New ObjectPropertyBindingRestorePoint()
