@@ -378,6 +378,8 @@ Namespace Configuration.Common.ViewModel
             MyBase.SetObjectData(info)
 
 
+            InitializeCollection()
+
             ' Retrieve values from serialization.
             SerializationTools.TryGetElementInSerializationInfo(info, "ComponentViewModels", m_ViewModels, New Dictionary(Of AdvancedConfigurableResource, ComponentViewModel))
         End Sub
