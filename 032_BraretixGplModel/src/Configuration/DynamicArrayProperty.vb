@@ -160,14 +160,14 @@ Public Class DynamicArrayProperty(Of T As ResourceProperty)
     ''' </Summary>
     Public Overrides Function GetSerializedValue() As String
         Dim foundBytes As New List(Of Byte)()
-        ' The data is read back in element-sized chunks, and chunks made only of the padding byte
-        ' are left out. The serialized text therefore holds only real elements.
+        ' The data is read back in element-sized chunks, and chunks past the elements present
+        ' made only of the padding byte are left out. The serialized text therefore holds only real elements.
         Dim singleElementSize As Integer = CType(EmptyElement, ResourceProperty).BinarySize
         Dim temporaryBuffer As Byte() = New Byte(singleElementSize - 1) {}
         Dim content As Byte() = GetBinaryData(Endianness.BigEndian)
         Using stream As New MemoryStream(content)
             While stream.Read(temporaryBuffer, 0, singleElementSize) > 0
-                If IsPaddingByteArray(temporaryBuffer) = False Then
+                If stream.Position <= GetCurrentBinarySize() OrElse IsPaddingByteArray(temporaryBuffer) = False Then
                     foundBytes.AddRange(temporaryBuffer)
                 End If
             End While
@@ -181,6 +181,7 @@ Public Class DynamicArrayProperty(Of T As ResourceProperty)
         Dim singleElementSize As Integer = CType(EmptyElement, ResourceProperty).BinarySize
         Dim temporaryBuffer As Byte() = New Byte(singleElementSize - 1) {}
         Dim content As Byte() = System.Convert.FromBase64String(value)
+        Clear()
         Using stream As New MemoryStream(content)
             ' One new element is added per element-sized chunk. Going through Add means input
             ' longer than the maximum throws.
