@@ -117,7 +117,7 @@ Namespace Configuration
                 Try
                     toFavoriteGroup.Favorites.Add(fav)
                 Catch ex As Exception
-
+                    fromFavoriteGroup.Favorites.Add(fav)
                 End Try
             End If
         Next
