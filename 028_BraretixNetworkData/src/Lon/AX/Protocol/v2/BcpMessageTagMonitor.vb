@@ -11,6 +11,7 @@ Namespace Lon.AX.Protocol.v2
         Inherits MessageTagMonitor
 
         Private WithEvents m_Timer As System.Timers.Timer
+        Private m_Polling As Integer
 
 
         Public Property TimeInterval As Double
@@ -116,13 +117,22 @@ Namespace Lon.AX.Protocol.v2
 
         ' Timer elapsed.
         Private Sub m_Timer_Elapsed(sender As Object, e As ElapsedEventArgs) Handles m_Timer.Elapsed
+            ' Elapsed runs on a thread-pool thread. A tick that arrives while the previous poll is
+            ' still running is skipped.
+            If System.Threading.Interlocked.CompareExchange(m_Polling, 1, 0) <> 0 Then Return
+            Try
+                PollStoredMessages()
+            Finally
+                System.Threading.Interlocked.Exchange(m_Polling, 0)
+            End Try
+        End Sub
+
+        Private Sub PollStoredMessages()
 
             ' Create the stored request object.
             Dim response As MessageGetStoredMsgs = New MessageGetStoredMsgs()
 
-            ' Elapsed runs on a thread-pool thread, and with AutoReset on, ticks can overlap when
-            ' a poll takes longer than the interval. A failed poll raises nothing and the next
-            ' tick tries again.
+            ' A failed poll raises nothing and the next tick tries again.
             Try
 
                 ' Get the stored message
