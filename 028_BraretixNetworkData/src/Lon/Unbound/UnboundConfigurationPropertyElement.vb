@@ -140,10 +140,11 @@ Namespace Lon.Unbound
 
 
         ''' <summary>
-        ''' Writes the stored bytes directly, skipping the base RawValue setter.
+        ''' Stores the bytes and sets them on the root node, so RawValue returns them.
         ''' </summary>
         Friend Sub FastSetRawValue(ByVal value As Byte())
             Me.m_RawValue = value
+            MyBase.RawValue = value
         End Sub
 
         ''' <summary>
