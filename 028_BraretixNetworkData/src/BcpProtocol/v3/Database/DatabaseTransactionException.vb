@@ -21,7 +21,7 @@ Namespace BcpProtocol.v3.Database
 #Region "Declarations - Properties"
 
     ''' <summary>
-    ''' Holds the enum's zero value when built with the parameterless or serialization constructor.
+    ''' Holds the enum's zero value when built with the parameterless constructor.
     ''' </summary>
     Public ReadOnly Property ErrorCode() As DatabaseResponseCode
         Get
@@ -43,6 +43,7 @@ Namespace BcpProtocol.v3.Database
 
     Protected Sub New(ByVal info As System.Runtime.Serialization.SerializationInfo, ByVal context As System.Runtime.Serialization.StreamingContext)
         MyBase.New(info, context)
+        Me.m_ErrorCode = CType(info.GetValue("DatabaseTransactionException.ErrorCode", GetType(DatabaseResponseCode)), DatabaseResponseCode)
     End Sub
 
     Public Sub New(ByVal message As String, ByVal errorCode As DatabaseResponseCode)
@@ -59,6 +60,11 @@ Namespace BcpProtocol.v3.Database
         MyBase.New(message, innerException)
         Me.m_ErrorCode = errorCode
         Me.m_CustomError = customError
+    End Sub
+
+    Public Overrides Sub GetObjectData(ByVal info As System.Runtime.Serialization.SerializationInfo, ByVal context As System.Runtime.Serialization.StreamingContext)
+        MyBase.GetObjectData(info, context)
+        info.AddValue("DatabaseTransactionException.ErrorCode", Me.m_ErrorCode, GetType(DatabaseResponseCode))
     End Sub
 
 End Class
