@@ -45,8 +45,7 @@ Namespace BcpProtocol.FieldBus
 #Region " Constructors "
 
     ''' <summary>
-    ''' The parameterless and serialization constructors leave ErrorClass and ErrorCode at their
-    ''' default enum values.
+    ''' The parameterless constructor leaves ErrorClass and ErrorCode at their default enum values.
     ''' </summary>
     Public Sub New()
       MyBase.New()
@@ -54,6 +53,8 @@ Namespace BcpProtocol.FieldBus
 
     Protected Sub New(ByVal info As System.Runtime.Serialization.SerializationInfo, ByVal context As System.Runtime.Serialization.StreamingContext)
       MyBase.New(info, context)
+      Me.m_ErrorClass = CType(info.GetValue("FieldBusTransactionException.ErrorClass", GetType(Braretix.Network.Data.Bacnet.ErrorClass)), Braretix.Network.Data.Bacnet.ErrorClass)
+      Me.m_ErrorCode = CType(info.GetValue("FieldBusTransactionException.ErrorCode", GetType(Braretix.Network.Data.Bacnet.ErrorCode)), Braretix.Network.Data.Bacnet.ErrorCode)
     End Sub
 
     Public Sub New(ByVal message As String, ByVal errorClass As Braretix.Network.Data.Bacnet.ErrorClass, ByVal errorCode As Braretix.Network.Data.Bacnet.ErrorCode)
@@ -76,6 +77,12 @@ Namespace BcpProtocol.FieldBus
     End Sub
 
 #End Region
+
+    Public Overrides Sub GetObjectData(ByVal info As System.Runtime.Serialization.SerializationInfo, ByVal context As System.Runtime.Serialization.StreamingContext)
+      MyBase.GetObjectData(info, context)
+      info.AddValue("FieldBusTransactionException.ErrorClass", Me.m_ErrorClass, GetType(Braretix.Network.Data.Bacnet.ErrorClass))
+      info.AddValue("FieldBusTransactionException.ErrorCode", Me.m_ErrorCode, GetType(Braretix.Network.Data.Bacnet.ErrorCode))
+    End Sub
 
   End Class
 
