@@ -24,4 +24,10 @@ Public Class UnitsTests
         Assert.Same(celsius.Group.BaseUsUnit, UnitsManager.GetUnit(EngineeringUnits.DegreesFahrenheit))
     End Sub
 
+    <Fact>
+    Public Sub CustomUnitConvertsWithItsFractionalOffset()
+        Dim shifted As New CustomUnit("Shifted", "sh", 1.0, 0.5, Braretix.Network.Data.MeasurementSystem.Metric)
+        Assert.Equal(1.5, shifted.ConvertValue(1.0, New CustomUnit("Plain", "pl")), 6)
+    End Sub
+
 End Class
