@@ -107,20 +107,23 @@ Namespace Lon.Drf
                 RawValueHolder.StartTransaction()
             End If
             BeginValueUpdate()
-            Dim ci As Integer
-            For Each element As TreeNodeBase In Nodes
-                ' Each element gets one character. Text shorter than the array clears the
-                ' remaining elements, and longer text is cut. Example: 5 elements given "ab" get
-                ' 'a', 'b', then three empty values.
-                If fields.Length > 0 AndAlso ci < fields(currentFieldIndex).Length Then
-                    element.AssignValueLeaf(fields(currentFieldIndex)(ci))
-                    ci += 1
-                Else
-                    element.AssignValueLeaf(String.Empty)
-                End If
-            Next
-            currentFieldIndex += 1
-            EndValueUpdate()
+            Try
+                Dim ci As Integer
+                For Each element As TreeNodeBase In Nodes
+                    ' Each element gets one character. Text shorter than the array clears the
+                    ' remaining elements, and longer text is cut. Example: 5 elements given "ab" get
+                    ' 'a', 'b', then three empty values.
+                    If fields.Length > 0 AndAlso ci < fields(currentFieldIndex).Length Then
+                        element.AssignValueLeaf(fields(currentFieldIndex)(ci))
+                        ci += 1
+                    Else
+                        element.AssignValueLeaf(String.Empty)
+                    End If
+                Next
+                currentFieldIndex += 1
+            Finally
+                EndValueUpdate()
+            End Try
 
             If isTransactionOwner Then
                 RawValueHolder.CommitTransaction()
