@@ -501,18 +501,21 @@ Namespace Lon.Drf
             ' bubbled call into this node returns early. Ancestors get one event for the whole
             ' batch after EndValueUpdate, not one per child.
             BeginValueUpdate()
-            For Each node As TreeNodeBase In m_Nodes
-                ' Children are visited in list order. The loop stops at the first child whose
-                ' offset lies past the end of the supplied bytes, so shorter input updates only
-                ' the leading fields.
-                If node.ByteOffset - startByteIndex >= rawValue.RawValue.Length Then Exit For
-                If node.HasChildren Then
-                    node.AssignRawValue(rawValue, startByteIndex, performValidation, False)
-                Else
-                    node.AssignRawValueLeaf(rawValue, startByteIndex, performValidation)
-                End If
-            Next
-            EndValueUpdate()
+            Try
+                For Each node As TreeNodeBase In m_Nodes
+                    ' Children are visited in list order. The loop stops at the first child whose
+                    ' offset lies past the end of the supplied bytes, so shorter input updates only
+                    ' the leading fields.
+                    If node.ByteOffset - startByteIndex >= rawValue.RawValue.Length Then Exit For
+                    If node.HasChildren Then
+                        node.AssignRawValue(rawValue, startByteIndex, performValidation, False)
+                    Else
+                        node.AssignRawValueLeaf(rawValue, startByteIndex, performValidation)
+                    End If
+                Next
+            Finally
+                EndValueUpdate()
+            End Try
 
             ' Save all nodes under this one together
             If isTransactionOwner Then Me.RawValueHolder.CommitTransaction()
