@@ -251,11 +251,10 @@ Namespace Lon.Lns
             AddHandler(ByVal value As EventHandler)
                 ' This is called when someone adds a handler 
                 ' to this event.
-                m_ManagementModeChangedHandlers.Add(value)
                 ' The LNS mode-change notification is started only for the first handler and ended
                 ' only when the last one is removed. Both calls need an open network; with
                 ' m_LnsSystem Nothing they throw.
-                If m_ManagementModeChangedHandlers.Count = 1 Then
+                If m_ManagementModeChangedHandlers.Count = 0 Then
                     Try
                         m_LnsSystem.BeginSystemMgmtModeChangeEvent()
                     Catch ex As COMException
@@ -263,6 +262,7 @@ Namespace Lon.Lns
                         Throw
                     End Try
                 End If
+                m_ManagementModeChangedHandlers.Add(value)
             End AddHandler
             RemoveHandler(ByVal value As EventHandler)
                 ' This is called when someone removes a handler 
