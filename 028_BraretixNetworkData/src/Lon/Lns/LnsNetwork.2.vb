@@ -360,9 +360,11 @@ Public Class LnsNetwork
             ' Monitor sets are destroyed when the network closes, so the reference is dropped
             ' rather than reused.
             m_SessionMonitorSet = Nothing
-            m_LnsSystem.Close()
-
-            m_LnsNetwork.Close()
+            Try
+                m_LnsSystem.Close()
+            Finally
+                m_LnsNetwork.Close()
+            End Try
 
         Catch ex As Exception
             ErrorManager.LogErrorBackgroundOnly(ex)
