@@ -67,9 +67,8 @@ Namespace Lon.Lns.Plugin
 
         Private Sub LoadCollection(ByVal owner As Object)
             Dim collectionLoader As New LnsEntityCollectionLoader(owner, "ComponentApps", GetType(LnsPluginCommandInfo))
-            ' Only an LcaNetwork collection owner gets the Loading hook. Dispose removes the hook
-            ' only when m_Owner is an LnsNetwork.
-            If TypeOf owner Is Echelon.LNS.Interop.LcaNetwork Then
+            ' Only a network owner gets the Loading hook, and Dispose removes it for that owner.
+            If TypeOf m_Owner Is LnsNetwork Then
                 AddHandler collectionLoader.Loading, AddressOf OnComponentAppsCollectionLoading
             End If
             m_PluginCommandInfos = New GenericNetworkObjectCollection(Of LnsPluginCommandInfo)(Me, "Plug-In Command Infos", collectionLoader)
@@ -208,10 +207,10 @@ Namespace Lon.Lns.Plugin
                         '   Then remove all found objects from the database & network
                         Try
                             info.NotifyProcessChanged(New ProcessingEventArgs("Removing plug-in commands", String.Format("Removing the command '{0}' from the device template '{1}'", cmd.Name, Me.Name), ProcessingEvents.ProcessingMethod))
-                            ' Removed from the cache before the interop collection. If the second
-                            ' call fails, the entry is gone locally but remains in ComponentApps.
-                            Me.PluginCommandInfos.Remove(cmd)
+                            ' Removed from the interop collection before the cache. If the first
+                            ' call fails, the entry stays in both.
                             Me.GetComponentApps().Remove(cmd.Name)
+                            Me.PluginCommandInfos.Remove(cmd)
                         Catch ex As System.OperationCanceledException
                             Throw
                         Catch ex As Exception
