@@ -114,7 +114,7 @@ Namespace Lon.Lns
         ''' </summary>
         Public Overrides ReadOnly Property Length() As Integer
             Get
-                If TypeInherited AndAlso Format IsNot Nothing Then
+                If TypeInherited AndAlso Format IsNot Nothing AndAlso Format.TypeRootNode IsNot Nothing Then
                     Return Format.TypeRootNode.NodeInfo.Size
                 End If
                 If m_Length = -1 Then
@@ -142,7 +142,7 @@ Namespace Lon.Lns
 
         Public Overrides ReadOnly Property TypeIndex() As Integer
             Get
-                If TypeInherited AndAlso Format IsNot Nothing Then
+                If TypeInherited AndAlso Format IsNot Nothing AndAlso Format.TypeRootNode IsNot Nothing Then
                     Return Format.TypeRootNode.NodeInfo.TypeIndex
                 End If
                 Try
@@ -156,7 +156,7 @@ Namespace Lon.Lns
 
         Public Overrides ReadOnly Property TypeScope() As FileScope
             Get
-                If TypeInherited AndAlso Format IsNot Nothing Then
+                If TypeInherited AndAlso Format IsNot Nothing AndAlso Format.TypeRootNode IsNot Nothing Then
                     Return Format.TypeRootNode.NodeInfo.TypeFile.Scope
                 End If
 
