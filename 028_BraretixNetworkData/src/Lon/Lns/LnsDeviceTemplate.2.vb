@@ -135,6 +135,9 @@ Namespace Lon.Lns
                 collectionLoader = New LnsEntityCollectionLoader(Me.m_LnsDeviceTemplate.[Interface], "NetworkVariables", GetType(LnsNetworkVariable))
                 Me.m_NetworkVariables = New GenericNetworkObjectCollection(Of INetworkVariable)(Me, "Network Variables", collectionLoader)
                 Me.SubObjects.Add(Me.m_NetworkVariables)
+
+                collectionLoader = New LnsEntityCollectionLoader(Me.m_LnsDeviceTemplate, "Extensions", GetType(LnsDatabaseFile))
+                Me.m_Extensions = New GenericNetworkObjectCollection(Of DatabaseFile)(Me, "Extensions", collectionLoader)
             Catch exception As Exception
                 ErrorManager.LogErrorBackgroundOnly(exception)
                 Throw
