@@ -93,7 +93,7 @@ Public Class LnsDeviceTemplateManager
             Throw
         Catch ex As Exception
             ' Failures other than cancellation are logged and Nothing is returned.
-            ErrorManager.LogError(New Exception(String.Format("While adding device template, an error occured. The error was:", programId.DeviceTemplateName), ex))
+            ErrorManager.LogError(New Exception(String.Format("While adding device template '{0}', an error occured. The error was:", programId.DeviceTemplateName), ex))
         Finally
             RemoveHandler info.ProcessingEvent, AddressOf plugin.OnProcessingEvent
         End Try
@@ -129,7 +129,7 @@ Public Class LnsDeviceTemplateManager
             createInfo.AddMainMethodArgument("Index", CShort(1))
             createInfo.AddNewObjectMethod("Import", xifFilePath)
             createInfo.CancelMethodName = "Remove"
-            createInfo.CancelMethodArguments = New Object() {IO.Path.GetFileNameWithoutExtension(xifFilePath)}
+            createInfo.CancelMethodArguments = New Object() {templateName}
 
             deviceTemplate = CType(CType(Me.Entity.Network, LnsNetwork).AddDeviceTemplate(createInfo), LnsDeviceTemplate)
         Else
@@ -475,8 +475,8 @@ Public Class LnsDeviceTemplateManager
 
         AddHandler info.ProcessingEvent, AddressOf owner.OnProcessingEvent
 
-        ' Only cancellation leaves this method. Other import errors are swallowed, so the loop
-        ' over the remaining plugins continues.
+        ' Only cancellation is thrown from this method. Other import errors are logged and not
+        ' rethrown, so the loop over the remaining plugins continues.
         Try
             info.Update(template.LnsInteropDeviceTemplate)
         Catch ex As OperationCanceledException
@@ -484,6 +484,8 @@ Public Class LnsDeviceTemplateManager
             Throw
         Catch ex As Exception
             'Continue with other plugins...
+            ErrorManager.LogError(New Exception(String.Format("While updating device template '{0}', an error occured. The error was:", templateName), ex))
+            Exit Sub
         Finally
             RemoveHandler info.ProcessingEvent, AddressOf owner.OnProcessingEvent
         End Try
@@ -604,6 +606,10 @@ Public Class LnsDeviceTemplateManager
                 runningProcess.Start()
                 ' Blocks until the compiler process has ended.
                 runningProcess.WaitForExit()
+
+                If runningProcess.ExitCode <> 0 Then
+                    Throw New Exception(String.Format("The xif compiler failed for '{0}' with exit code {1}.", file, runningProcess.ExitCode))
+                End If
             End Using
 
             System.Threading.Thread.Sleep(200)
