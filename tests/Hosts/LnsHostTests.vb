@@ -26,4 +26,24 @@ Public Class LnsHostTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub ReportsModeChangesToASubscriptionMadeAfterOneWhileClosed()
+        Dim server As LnsObjectServer = LnsObjectServer.Instance
+        Try
+            Assert.Equal(1, server.Networks.Count)
+            Dim network As LnsNetwork = CType(server.Networks(0), LnsNetwork)
+            Dim changes As Integer = 0
+            Dim handler As EventHandler = Sub(sender, e) changes += 1
+            ' While closed the network has no system to start the mode change event on.
+            Assert.ThrowsAny(Of Exception)(Sub() AddHandler network.ManagementModeChanged, handler)
+
+            network.Open()
+            AddHandler network.ManagementModeChanged, handler
+            network.ManagementMode = If(network.ManagementMode = ManagementMode.OnNet, ManagementMode.OffNet, ManagementMode.OnNet)
+            Assert.Equal(1, changes)
+        Finally
+            server.Dispose()
+        End Try
+    End Sub
+
 End Class
