@@ -43,7 +43,7 @@ Namespace Lon.Xif
 		''' !service_type | service_type
 		''' Default: !service_type
 		''' </summary>
-		<ConstantValueAttribute(MessageTagConfiguration.Direction, 0, "Reserved Field")>
+		<ConstantValueAttribute(MessageTagConfiguration.DefaultServiceType, 0, "Reserved Field")>
 		DefaultServiceType
 
 		''' <summary>
@@ -71,7 +71,7 @@ Namespace Lon.Xif
 		''' use_authentication | !use_authentication | default_use_authentication
 		''' Default: use_authentication
 		''' </summary>
-		<ConstantValueAttribute(MessageTagConfiguration.UseAuthenticationChangeable, 0, "Reserved Field")>
+		<ConstantValueAttribute(MessageTagConfiguration.UsePriorityByDefault, 0, "Reserved Field")>
 		UsePriorityByDefault
 
 		''' <summary>
