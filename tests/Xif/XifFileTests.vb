@@ -54,4 +54,21 @@ Public Class XifFileTests
         Assert.Equal(1, System.Text.RegularExpressions.Regex.Matches(read.GetXifDefinition(), "VAR nviLevel 3 0 0 2").Count)
     End Sub
 
+    <Fact>
+    Public Sub XifWithoutObjectsIsWrittenWithTheNoObjectsLineAndReadBack()
+        Dim source As New XifFile()
+        source.Name = "plain.xif"
+        source.ProgramId = New Lon.ProgramIdInfo("9FFFFF0500000403")
+        source.NetworkVariables.Add(New NetworkVariable(source, "nvoFree 0 0 0 0" & vbLf & "0 1 63 1 2 1 0 1 0 1 0 0 0" & vbLf & """" & vbLf & "105 * 1"))
+
+        Dim xif As String = source.GetXifDefinition()
+        ' The header's "*" line is followed by the "*" line that stands for no objects.
+        Assert.Contains("*" & Environment.NewLine & "*" & Environment.NewLine & "VAR nvoFree", xif)
+        Dim read As New XifFile(xif, True)
+
+        Assert.Empty(read.LonMarkObjects)
+        Assert.Equal(New String() {"nvoFree"}, read.NetworkVariables.Select(Function(nv) nv.Name).ToArray())
+        Assert.Equal(105, read.NetworkVariables(0).TypeIndex)
+    End Sub
+
 End Class
