@@ -180,11 +180,11 @@ Namespace CodeLibrary
 
 			Dim copy As CodeLibrarySnippetLink = DirectCast(Clone(), CodeLibrarySnippetLink)
 
-			intoNode.Nodes.Add(copy)
+			' IO.File.Copy throws if the target file already exists, so the copy node is added only
+			' after the file copy has succeeded.
+			IO.File.Copy(Path, IO.Path.Combine(intoNode.Path, IO.Path.GetFileName(FileName)))
 
-			' Added first so copy.Path lies under intoNode. IO.File.Copy throws if the target file
-			' already exists.
-			IO.File.Copy(Path, copy.Path)
+			intoNode.Nodes.Add(copy)
 
 			Return copy
 
