@@ -104,11 +104,10 @@ Namespace CodeLibrary
 
 			Dim copy As CodeLibraryFolder = DirectCast(Clone(), CodeLibraryFolder)
 
-			' Added first so that copy.Path resolves under intoNode before the directory is copied
-			' there.
-			intoNode.Nodes.Add(copy)
+			' The copy node is added only after the directory copy has succeeded.
+			My.Computer.FileSystem.CopyDirectory(Path, IO.Path.Combine(intoNode.Path, Name))
 
-			My.Computer.FileSystem.CopyDirectory(Path, copy.Path)
+			intoNode.Nodes.Add(copy)
 
 			Return copy
 
