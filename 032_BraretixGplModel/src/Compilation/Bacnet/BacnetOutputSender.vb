@@ -84,10 +84,11 @@ Namespace Compilation.Bacnet
                 'Start the device by sending the Restart command.
                 programObject.SendProgramChangeRequest(ProgramRequest.Restart)
             Catch ex As ProgramChangeFailedException
-                ' A failed Halt or Restart is logged with the device's halt description and is not
-                ' rethrown, so the caller returns normally.
+                ' A failed Halt or Restart is logged with the device's halt description and is
+                ' rethrown, so the caller sees the failure.
                 Dim descriptionOfHalt = programObject.DescriptionOfHalt
                 ErrorManager.LogError(ex, "The device has not been able to run the code. The error was: " + descriptionOfHalt + " Extra information: ")
+                Throw
             Finally
                 If dbService IsNot Nothing Then
                     dbService.ReadPropertyFromDatabaseFallbackEnabled = True
