@@ -164,7 +164,7 @@ Partial Public Class IPCompilation
             Case InstructionCode.Equal
                 Return New IPInstruction(IPInstructionCode.Equal)
             Case InstructionCode.Maximum
-                Return New IPInstruction(IPInstructionCode.Minimum)
+                Return New IPInstruction(IPInstructionCode.Maximum)
             Case InstructionCode.Minimum
                 Return New IPInstruction(IPInstructionCode.Minimum)
             Case InstructionCode.Average
