@@ -1,0 +1,24 @@
+Imports Braretix.Gpl.Model.CodeLibrary
+
+''' <summary>The code library (032): a project link copied into the folder that already holds its file.</summary>
+Public Class CodeLibraryCopyTests
+
+    <Fact>
+    Public Sub AProjectLinkCopiedIntoItsOwnFolderLeavesTheFolderAsItWas()
+        Dim folderPath = Path.Combine(Path.GetTempPath(), "Library" & Guid.NewGuid().ToString("N").Substring(0, 6))
+        Directory.CreateDirectory(folderPath)
+        Try
+            Dim folder As New CodeLibraryFolder(folderPath)
+            Dim link As New CodeLibraryProjectLink("Demo.gpi")
+            folder.Nodes.Add(link)
+            File.WriteAllText(link.Path, "project")
+
+            Assert.Throws(Of IOException)(Function() link.CopyTo(folder))
+            ' No second node stands for the same file: removing one would delete the original.
+            Assert.Same(link, Assert.Single(folder.Nodes))
+        Finally
+            Directory.Delete(folderPath, True)
+        End Try
+    End Sub
+
+End Class
