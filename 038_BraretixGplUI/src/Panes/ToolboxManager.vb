@@ -397,15 +397,16 @@ Public Class ToolboxManager
     Private Function AssemblyResolve(sender As Object, args As ResolveEventArgs) As System.Reflection.Assembly Handles m_Assembly.AssemblyResolve
         ' In the designer no toolbox assembly is resolved.
         If Me.DesignMode = True Then Return Nothing
+        Dim requestedName As String = New Reflection.AssemblyName(args.Name).Name
         For Each assembly As Reflection.Assembly In AppDomain.CurrentDomain.GetAssemblies()
-            If assembly.GetName().Name = args.Name Then
+            If assembly.GetName().Name = requestedName Then
                 Return assembly
             End If
         Next
 
         ' Toolbox files in the runtime directory are loaded as assemblies named
         ' "<name>.<extension>".
-        Dim filename As String = IO.Path.Combine(GeneralSettings.ToolboxRunTimeDirectory, args.Name + "." + GeneralSettings.ToolboxFileExtension)
+        Dim filename As String = IO.Path.Combine(GeneralSettings.ToolboxRunTimeDirectory, requestedName + "." + GeneralSettings.ToolboxFileExtension)
         If IO.File.Exists(filename) Then
             Return Reflection.Assembly.LoadFrom(filename)
         End If
