@@ -119,7 +119,7 @@ Namespace Configuration.ShortStack
             ' rather than creating a duplicate name.
             If FindFavoriteGroupInfo(CStr(e.NewValue)) IsNot Nothing Then
                 ConfigHolder.FavoriteGroups.Remove(groupInfo)
-            Else
+            ElseIf groupInfo IsNot Nothing Then
                 groupInfo.GroupName = CStr(e.NewValue)
             End If
 
@@ -332,7 +332,7 @@ Namespace Configuration.ShortStack
 
         Public Overrides Sub Cancel()
             If m_ConfigurationHolderBackup IsNot Nothing Then
-                m_ConfigurationHolder = m_ConfigurationHolderBackup
+                m_ConfigurationHolder = m_ConfigurationHolderBackup.Clone()
             End If
 
             MyBase.Cancel()
