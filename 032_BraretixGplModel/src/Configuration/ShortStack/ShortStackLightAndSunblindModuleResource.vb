@@ -349,12 +349,16 @@ Namespace Configuration.ShortStack
 
             For Each tempModule As ShortStackLightAndSunblindModuleResource In Me.ResourceManager.GetResources(Of ShortStackLightAndSunblindModuleResource)(True)
                 Dim tempModuleInfo As LightAndSunblindModuleInfo = LightAndSunblindModuleManager.GetLightAndSunblindModule(CInt(tempModule.ModuleIdentifier.Value))
+                ' An unknown identifier builds no children; an incompatible model builds them from the fallback -1.
+                If tempModuleInfo Is Nothing Then Continue For
+                If tempModuleInfo.IsPlatformCompatible(Me.DevicePlatform) = False Then tempModuleInfo = LightAndSunblindModuleManager.GetLightAndSunblindModule(-1)
 
                 lightSum += tempModuleInfo.LightOutputs.Count
                 sunblindSum += tempModuleInfo.SunblindOutputs.Count
 
                 If tempModule Is Me Then tempCurrentModuleInfo = tempModuleInfo
             Next
+            If tempCurrentModuleInfo Is Nothing Then Return
 
             ' The light and sunblind sums cover every module, but only a module that has outputs
             ' of that kind itself raises the error. For example, with a maximum of 16 and modules
