@@ -506,6 +506,9 @@ Namespace Configuration.IP
             ' Totals cover every light and sunblind module in the manager, including this one.
             For Each resource In Me.ResourceManager.GetResources(Of BacnetIPLightAndSunblindModuleResource)(True)
                 Dim moduleInfo As LightAndSunblindModuleInfo = LightAndSunblindModuleManager.GetLightAndSunblindModule(resource.ModuleIdentifier.Value)
+                ' An unknown identifier builds no children; an incompatible model builds them from the -1 entry.
+                If moduleInfo Is Nothing Then Continue For
+                If Not moduleInfo.IsPlatformCompatible(Me.DevicePlatform) Then moduleInfo = LightAndSunblindModuleManager.GetLightAndSunblindModule(-1)
                 totalLightOutputs += moduleInfo.LightOutputs.Count
                 totalSunblindOutputs += moduleInfo.SunblindOutputs.Count
 
@@ -513,6 +516,7 @@ Namespace Configuration.IP
                     currentModuleInfo = moduleInfo
                 End If
             Next
+            If currentModuleInfo Is Nothing Then Return
 
             ' Only modules that have light outputs report the overflow. For example, three modules
             ' with 6 light outputs each total 18, and each of them throws, while a sunblind-only
