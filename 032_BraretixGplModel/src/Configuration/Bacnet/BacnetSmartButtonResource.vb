@@ -325,6 +325,11 @@ Namespace Configuration.Bacnet
         End Sub
 
         Protected Overrides Sub OnFirstUserAdded(user As ResourceUserInfo)
+            GetTemperatureObjectResource().Visible.Value = True
+            GetDigitalInput1ObjectResource().Visible.Value = True
+            GetDigitalInput2ObjectResource().Visible.Value = True
+            GetDigitalInput3ObjectResource().Visible.Value = True
+            GetDigitalInput4ObjectResource().Visible.Value = True
             ' At this point, a device platform be available so we can serialize the resource into the Object Manager
             If Me.Project IsNot Nothing AndAlso Me.DevicePlatform IsNot Nothing AndAlso Not Me.Project.ChangingDevicePlatform Then
                 ' Serialize the resource into the Object Manager
