@@ -117,13 +117,17 @@ Namespace Configuration.ShortStack
                 ' Send learn command                
                 Platform.SendPrivateTransferMessage(ExplicitMessageType.Write, PrivateTransferService.LearnCommand, New [Byte]() {StartLearnCode})
                 ' The flag is set only once the start command was sent. If sending throws, it
-                ' stays False and StopLearnMode will not act.
+                ' stays False and the monitor is stopped below.
                 m_LearnModeActive = True
 
                 ' Start monitoring for incoming wireless telegrams
                 AddHandler m_Monitor.UpdateReceived, AddressOf OnPrivateTransferMessageReceived
             Catch ex As Exception
                 ErrorManager.LogError(ex, "Unable to send the start Learn command to the device. The error was: ")
+                If Not m_LearnModeActive AndAlso m_Monitor IsNot Nothing Then
+                    m_Monitor.StopMonitoring()
+                    m_Monitor = Nothing
+                End If
             End Try
         End Sub
 
