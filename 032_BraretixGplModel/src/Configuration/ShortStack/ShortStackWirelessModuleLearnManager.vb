@@ -146,6 +146,10 @@ Namespace Configuration.ShortStack
 
             Catch ex As Exception
                 ErrorManager.LogError(ex, "Unable to send the start Learn command to the device. The error was: ")
+                If Not Me.m_LearnModeActive AndAlso Me.m_Monitor IsNot Nothing Then
+                    Me.m_Monitor.StopMonitoring()
+                    Me.m_Monitor = Nothing
+                End If
             End Try
         End Sub
 
