@@ -99,13 +99,13 @@ Namespace Configuration.ShortStack
 
       Dim descriptionAttribute = CType(Attribute.GetCustomAttribute(Me.GetType(), GetType(System.ComponentModel.DescriptionAttribute), False), DescriptionAttribute)
 
-      For Each relation In GetRelationsAsSource(GetType(ShortStackWirelessInputResource))
+      For Each relation In CType(resource, ShortStackWirelessModuleResource).GetRelationsAsSource(GetType(ShortStackWirelessInputResource))
         Dim res As ShortStackWirelessInputResource = DirectCast(relation.ToResource, ShortStackWirelessInputResource)
         ' A default input name is "<Description> <n> <CustomInputName>" for any number n. Inputs
         ' still carrying such a name are renumbered for the target, and custom names are left
         ' alone. For example, "Wireless Sensor 3 Temp" copied to a resource with Index 4 becomes
         ' "Wireless Sensor 5 Temp".
-        Dim defaultNamePattern As String = [String].Format("^{0} {1} {2}$", descriptionAttribute.Description, "\d+", res.CustomInputName.Value)
+        Dim defaultNamePattern As String = [String].Format("^{0} {1} {2}$", Regex.Escape(descriptionAttribute.Description), "\d+", Regex.Escape(res.CustomInputName.Value))
 
         If Regex.IsMatch(res.InputName.Value, defaultNamePattern, RegexOptions.CultureInvariant Or RegexOptions.IgnoreCase) Then
           res.InputName.Value = [String].Format("{0} {1} {2}", descriptionAttribute.Description, resource.Index + 1, res.CustomInputName.Value)
