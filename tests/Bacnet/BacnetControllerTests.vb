@@ -3,6 +3,7 @@ Imports System.Windows.Forms
 Imports Braretix.Gpl.Model
 Imports Braretix.Gpl.Model.Configuration
 Imports Braretix.Gpl.Model.Configuration.Bacnet
+Imports Braretix.Gpl.Model.Configuration.Bacnet.ViewModel
 Imports Braretix.Gpl.Model.Shapes.Blocks
 Imports Braretix.Gpl.Model.Shapes.Blocks.Bacnet
 Imports Braretix.Gpl.UI
@@ -91,6 +92,33 @@ Public Class BacnetControllerTests
                     Assert.Equal("Supply setpoint", values(1).Name)
                     Assert.Equal(21.5F, CSng(values(1).DefaultValue.Value))
                 End Using
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub ANotificationRecipientShowsItsAddressTypeAndStoresTheChosenNotifications()
+        WithGfxOnController1(
+            Sub(app, dialogs)
+                Dim project = app.ProjectManager.Project
+                Dim notificationClass = CType(project.DevicePlatform.CreateResource(GetType(BacnetNotificationClassResource), project.ResourceManager.GetFirstResourceIndex(GetType(BacnetNotificationClassResource), True)), BacnetNotificationClassResource)
+                project.ResourceManager.AddResourceInfo(notificationClass)
+                ' The tree's Add on the class's recipients.
+                Dim view = CType(project.ViewModelManager.GetViewModelObject(notificationClass), BacnetNotificationClassViewModel)
+                view.CreateObject(view.Recipients.Value)
+                Dim recipient = view.Recipients.Value.Last()
+                Dim destination = CType(notificationClass.Destinations.Elements.Last(), BacnetDestinationProperty)
+
+                recipient.NotificationType.Value = BacnetNotificationType.Unconfirmed
+                Assert.False(CBool(destination.IssueConfirmedNotifications.Value))
+                recipient.NotificationType.Value = BacnetNotificationType.Confirmed
+                Assert.True(CBool(destination.IssueConfirmedNotifications.Value))
+
+                ' A MAC of six octets is an IP address, one octet an MS/TP address.
+                destination.Recipient.MacAddressLength.Value = 6
+                Assert.Equal(BacnetRecipientAddressType.IP, recipient.Recipient.Value.AddressType.Value)
+                destination.Recipient.MacAddressLength.Value = 1
+                Assert.Equal(BacnetRecipientAddressType.MSTP, recipient.Recipient.Value.AddressType.Value)
+                Assert.Empty(dialogs)
             End Sub)
     End Sub
 
