@@ -216,7 +216,7 @@ Namespace Configuration.Common.ViewModel
                 FastSetValue(Me.ViewProperty, m_ModelProperty)
             Else
                 Dim flags As BindingFlags = BindingFlags.Instance Or BindingFlags.Public Or BindingFlags.NonPublic
-                Dim method = Me.Owner.GetType().GetMethod(Me.MethodeViewToModel, flags)
+                Dim method = FindMethod(Me.Owner.GetType(), Me.MethodeViewToModel, flags)
                 Try
                     method.Invoke(Me.Owner, New Object() {Me.ViewProperty, Me.ModelProperty})
                 Catch exp As TargetInvocationException
