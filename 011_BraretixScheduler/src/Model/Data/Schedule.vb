@@ -732,7 +732,7 @@ Namespace Model.Data
             writer.WriteStartElement(name)
             If withVersion Then
                 ' The date is UTC in a fixed, culture-independent pattern.
-                Tool.Text.WriteXmlAttribute(writer, "Date", DateTime.UtcNow.ToString("yyyy-MM-dd HH:mm:ss"))
+                Tool.Text.WriteXmlAttribute(writer, "Date", DateTime.UtcNow.ToString("yyyy-MM-dd HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture))
                 ' Each versioned write increments Version and raises its change event, so
                 ' ToXml(True) changes the schedule.
                 Me.Version += 1
