@@ -174,7 +174,7 @@ Namespace Model.Data
         Public Sub WriteXml(ByVal writer As System.Xml.XmlWriter, ByVal name As String, ByVal withVersion As Boolean)
             writer.WriteStartElement(name)
             If withVersion Then
-                Text.WriteXmlAttribute(writer, "Date", Date.UtcNow.ToString("yyyy-MM-dd HH:mm:ss"))
+                Text.WriteXmlAttribute(writer, "Date", Date.UtcNow.ToString("yyyy-MM-dd HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture))
 
                 Me.Version += 1
 
