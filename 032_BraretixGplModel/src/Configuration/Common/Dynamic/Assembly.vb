@@ -117,9 +117,14 @@ Namespace Configuration.Common.Dynamic
 		''' </summary>
         Protected Overrides Sub SetObjectData(info As System.Runtime.Serialization.SerializationInfo)
 			MyBase.SetObjectData(info)
-            ' Assigning the field directly raises no Inserted events, so SetAssembly is not called
-            ' here for the restored commands.
+            ' Assigning the field directly raises no Inserted events, so the restored commands are
+            ' attached to this assembly here.
             Me.m_Commands = DirectCast(info.GetValue("Commands", GetType(PowerList(Of DynamicConfigCommand))), PowerList(Of DynamicConfigCommand))
+            If Me.m_Commands IsNot Nothing Then
+                For Each cmd In Me.m_Commands
+                    cmd.SetAssembly(Me)
+                Next
+            End If
 		End Sub
 
 		''' <summary>
