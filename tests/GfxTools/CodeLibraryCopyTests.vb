@@ -5,10 +5,8 @@ Public Class CodeLibraryCopyTests
 
     <Fact>
     Public Sub AProjectLinkCopiedIntoItsOwnFolderLeavesTheFolderAsItWas()
-        Dim folderPath = Path.Combine(Path.GetTempPath(), "Library" & Guid.NewGuid().ToString("N").Substring(0, 6))
-        Directory.CreateDirectory(folderPath)
-        Try
-            Dim folder As New CodeLibraryFolder(folderPath)
+        Using library As New TempFolder()
+            Dim folder As New CodeLibraryFolder(library.Path)
             Dim link As New CodeLibraryProjectLink("Demo.gpi")
             folder.Nodes.Add(link)
             File.WriteAllText(link.Path, "project")
@@ -16,9 +14,7 @@ Public Class CodeLibraryCopyTests
             Assert.Throws(Of IOException)(Function() link.CopyTo(folder))
             ' No second node stands for the same file: removing one would delete the original.
             Assert.Same(link, Assert.Single(folder.Nodes))
-        Finally
-            Directory.Delete(folderPath, True)
-        End Try
+        End Using
     End Sub
 
 End Class

@@ -223,7 +223,7 @@ Namespace Configuration.Bacnet
 
             ' The zone is reloaded only for a direct change of TimeZoneName. During
             ' deserialization, an update or a read from the device, the stored DST fields are kept.
-            If Not Deserializing AndAlso Not InUpdate AndAlso Not _readingFromDevice AndAlso e.Property Is TimeZoneName Then LoadTimeZone(Braretix.Shared.Tools.TimeZoneInfo.FromStandardName(TimeZoneName.Value))
+            If Not Deserializing AndAlso Not InUpdate AndAlso Not m_ReadingFromDevice AndAlso e.Property Is TimeZoneName Then LoadTimeZone(Braretix.Shared.Tools.TimeZoneInfo.FromStandardName(TimeZoneName.Value))
 
         End Sub
 
@@ -231,8 +231,8 @@ Namespace Configuration.Bacnet
 
 #Region " Overriden public sub: ReadConfigurationFromDevice "
 
-        <NonSerialized>
-        Private _readingFromDevice As Boolean
+        <NonSerialized()>
+        Private m_ReadingFromDevice As Boolean
 
         Public Overrides Sub ReadConfigurationFromDevice(platform As Platforms.Platform)
 
@@ -240,11 +240,11 @@ Namespace Configuration.Bacnet
 
             ' Assigning the name passes through OnResourcePropertyChanged. The flag keeps that
             ' from reloading the DST fields, so the values just read are kept.
-            _readingFromDevice = True
+            m_ReadingFromDevice = True
             Try
                 TimeZoneName.Value = GetTimeZoneName()
             Finally
-                _readingFromDevice = False
+                m_ReadingFromDevice = False
             End Try
 
         End Sub

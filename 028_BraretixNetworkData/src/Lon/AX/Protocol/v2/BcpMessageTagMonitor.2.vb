@@ -112,10 +112,15 @@ Namespace Lon.AX.Protocol.v2
         ''' running is skipped.
         ''' </summary>
         Private Sub m_Timer_Elapsed(sender As Object, e As ElapsedEventArgs) Handles m_Timer.Elapsed
-            If System.Threading.Interlocked.CompareExchange(m_Polling, 1, 0) <> 0 Then
-                Return
-            End If
+            If System.Threading.Interlocked.CompareExchange(m_Polling, 1, 0) <> 0 Then Return
             Try
+                PollStoredMessages()
+            Finally
+                System.Threading.Interlocked.Exchange(m_Polling, 0)
+            End Try
+        End Sub
+
+        Private Sub PollStoredMessages()
             Dim storedMessages As New MessageGetStoredMsgs
             Try
                 storedMessages = GetStoredMessages()
@@ -137,9 +142,6 @@ Namespace Lon.AX.Protocol.v2
                     End If
                 Next
             End If
-            Finally
-                System.Threading.Interlocked.Exchange(m_Polling, 0)
-            End Try
         End Sub
 
 #End Region

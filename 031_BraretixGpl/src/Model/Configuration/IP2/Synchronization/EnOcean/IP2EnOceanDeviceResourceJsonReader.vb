@@ -9,7 +9,6 @@ Imports Braretix.Shared.Properties
 Imports Braretix.Shared.Tools
 Imports Newtonsoft.Json.Linq
 Imports System.Globalization
-Imports System.Linq
 Imports System.Reflection
 
 Namespace Model.Configuration.IP2.Synchronization.EnOcean
