@@ -115,12 +115,13 @@ Namespace Configuration
         End Sub
 
         ''' <summary>
-        ''' When changed, the table reverts its entries and listeners get the table and the saved
-        ''' table.
+        ''' When changed, the saved table comes back and reverts its entries, and listeners get the
+        ''' table and the saved table.
         ''' </summary>
         Public Overrides Sub Cancel()
             If Me.HasChanged = True Then
                 Dim prevent As New PropertyValueChangedEventArgs(Me, Me.m_Value, Me.m_OldValue)
+                Me.m_Value = Me.m_OldValue
                 Me.m_Value.Cancel()
                 OnValueChanged(prevent)
             Else : Me.m_Value = Me.m_OldValue
