@@ -384,9 +384,8 @@ Namespace Configuration.NeuronChip
         Try
           data.Data = GetBinarySettings(platform)
           data.FileIndex = 6
-          ' This offset matches the one used for reading only while GetBinarySettings returns
-          ' exactly FloatingConfigurationSize bytes.
-          data.StartPosition = FloatingConfigurationPos + (data.DataLength * Index)
+          ' Same record offset as the read in ReadConfigurationFromDevice.
+          data.StartPosition = FloatingConfigurationPos + (FloatingConfigurationSize * Index)
           CType(platform.Device, LonDevice).WriteFtpFile(data)
           ' The resource version is recorded only after a successful write; a failure rethrows and
           ' skips it.
