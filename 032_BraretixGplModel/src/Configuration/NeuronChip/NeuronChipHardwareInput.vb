@@ -202,7 +202,7 @@ Namespace Configuration.NeuronChip
         End Sub
 
         Private Sub InitializeObjects()
-            Dim i As Integer = 1
+            Dim i As Integer = 0
             While i <= 15
                 m_InputValues.Elements.Add(New UnboundConfigurationPropertyElement(m_InputValues, i))
                 m_FinalValues.Elements.Add(New UnboundConfigurationPropertyElement(m_FinalValues, i))
