@@ -530,6 +530,7 @@ Namespace Configuration.NeuronChip
                 Case 2 : res = "PWM"
                 Case 3 : res = "Analog 0 - 10 V"
                 Case 4 : res = "Analog 4 - 20 mA"
+                Case 5 : res = "Floating"
             End Select
             Return res
         End Function
