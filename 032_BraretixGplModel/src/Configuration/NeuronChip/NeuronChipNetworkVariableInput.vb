@@ -319,7 +319,7 @@ Namespace Configuration.NeuronChip
             MyBase.OnPropertyChanged(e)
             ' A rename writes the new name to the device only when RenameNetworkVariable is set.
             If e.PropertyName = "Name" Then
-                If GeneralSettings.RenameNetworkVariable = True Then
+                If GeneralSettings.RenameNetworkVariable = True AndAlso Me.DevicePlatform IsNot Nothing Then
                     WriteNvName(CType(Me.DevicePlatform, Platforms.NeuronChip.NeuronChipPlatform), GeneralSettings.AddPrefixToNetWorkVariable)
                 End If
             End If
