@@ -353,9 +353,9 @@ Namespace Configuration.NeuronChip
 
         Protected Overrides Sub OnPropertyChanged(ByVal e As PropertyChangedEventArgs)
             MyBase.OnPropertyChanged(e)
-            ' Every name change is pushed to the device while renaming is enabled, which needs
-            ' DevicePlatform to be a NeuronChipPlatform.
-            If e.PropertyName = "Name" AndAlso GeneralSettings.RenameNetworkVariable Then
+            ' Every name change is pushed to the device while renaming is enabled and a
+            ' DevicePlatform, a NeuronChipPlatform, is set.
+            If e.PropertyName = "Name" AndAlso GeneralSettings.RenameNetworkVariable AndAlso DevicePlatform IsNot Nothing Then
                 WriteNvName(CType(DevicePlatform, NeuronChipPlatform), GeneralSettings.AddPrefixToNetWorkVariable)
             End If
         End Sub
