@@ -26,7 +26,7 @@ Public NotInheritable Class NeuronChipSerializer
             If res.Length > 0 Then
                 ' Drops the delimiter after the last value; with ";" the values 01 and 0A02 give
                 ' "01;0a02".
-                res = res.Substring(0, res.Length - 1)
+                res = res.Substring(0, res.Length - Len(delimeter))
             End If
         End If
         Return res
@@ -46,7 +46,7 @@ Public NotInheritable Class NeuronChipSerializer
                 res &= delimeter
             Next
             If res.Length > 0 Then
-                res = res.Substring(0, res.Length - 1)
+                res = res.Substring(0, res.Length - Len(delimeter))
             End If
         End If
 
