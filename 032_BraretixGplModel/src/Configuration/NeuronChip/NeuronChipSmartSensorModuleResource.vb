@@ -838,9 +838,13 @@ Namespace Configuration.NeuronChip
         ' temp. control outputs
         Dim sourceRel As List(Of ResourceRelationship) = GetRelationsAsSource(GetType(NeuronChipSmartSensorOutputResource))
         Dim targetRel As List(Of ResourceRelationship) = targetResource.GetRelationsAsSource(GetType(NeuronChipSmartSensorOutputResource))
-        ' Output resources are paired by position in the two relation lists, not by name or type.
+        ' Output resources are paired by output type; a target output with no source output of the
+        ' same type is left as it is.
         For i = 0 To targetRel.Count - 1
-          CType(sourceRel(i).ToResource, ConfigurableResource).CopyTo(CType(targetRel(i).ToResource, ConfigurableResource))
+          Dim sourceOutput As NeuronChipSmartSensorOutputResource = GetSmartSensorOutputResource(CType(targetRel(i).ToResource, NeuronChipSmartSensorOutputResource).OutputType)
+          If sourceOutput IsNot Nothing Then
+            CType(sourceOutput, ConfigurableResource).CopyTo(CType(targetRel(i).ToResource, ConfigurableResource))
+          End If
         Next
       End If
     End Sub
