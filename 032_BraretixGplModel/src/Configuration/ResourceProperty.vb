@@ -173,7 +173,12 @@ Namespace Configuration
         Public Overridable Sub ReadBinaryDataFromStream(ByVal stream As System.IO.Stream, ByVal endianness As Endianness, ByVal saveAfter As Boolean)
             ' Requests exactly BinarySize bytes from the stream.
             Dim data(BinarySize - 1) As Byte
-            stream.Read(data, 0, Me.BinarySize)
+            Dim total As Integer = 0
+            While total < data.Length
+                Dim count As Integer = stream.Read(data, total, data.Length - total)
+                If count <= 0 Then Throw New System.IO.EndOfStreamException()
+                total += count
+            End While
             Me.SetBinaryData(data, endianness, saveAfter)
         End Sub
 
