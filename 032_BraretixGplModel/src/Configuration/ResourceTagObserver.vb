@@ -445,7 +445,7 @@ Namespace Configuration
                 ' or removed events and a property-changed event.
                 Dim tagOwner = GetPropertyChangedTagOwner(e)
 
-                If tagOwner IsNot Nothing Then
+                If ShouldObserveTag(tagOwner) Then
                     ' This event is raised directly and not through an overridable method, unlike
                     ' the added and removed events.
                     RaiseEvent ResourceTagPropertyChanged(Me, New ResourceTagPropertyChangedEventArgs(Of T)(e.Resource, DirectCast(tagOwner, T), e))
