@@ -184,16 +184,19 @@ Namespace Configuration
 
         ' Swap in the platform-created instance when the stored entry is of another type, so the
         ' platform's concrete type is kept.
+        Dim isNewEntry As Boolean = False
         If foundResource Is Nothing OrElse foundResource.GetType() IsNot newResourceInfo.GetType() Then
+          If foundResource IsNot Nothing Then Me.Remove(foundResource)
           foundResource = newResourceInfo
           foundResource.SetResourceManager(m_ResourceManager, False)
+          isNewEntry = True
         End If
 
         If resourceUser IsNot Nothing Then
           foundResource.ResourceUsers.Add(New ResourceUserInfo(resourceUser, index))
         End If
 
-        Me.Add(foundResource)
+        If isNewEntry Then Me.Add(foundResource)
       End If
       If resourceUser IsNot Nothing AndAlso foundResource.Active = False Then
         foundResource.Active = True
