@@ -195,6 +195,8 @@ Namespace Configuration
                 Case ScalarPropertyType.Real32Bits
                     ValidateValueRange(value, Single.MinValue, Single.MaxValue)
                     m_Value = CType(value, Single)
+                Case ScalarPropertyType.Real64Bits
+                    m_Value = value
                 Case ScalarPropertyType.SignedInteger8Bits
                     ValidateValueRange(value, SByte.MinValue, SByte.MaxValue)
                     m_Value = CType(value, SByte)
