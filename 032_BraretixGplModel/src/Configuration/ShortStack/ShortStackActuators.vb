@@ -419,7 +419,10 @@ Namespace Configuration.ShortStack
         If Not Object.Equals(value, m_Format) Then
           Dim pre As PropertyChangedEventArgs = New PropertyChangedEventArgs(Me, "Format", m_Format, value)
           m_Format = value.Clone()
-          CType(GetNetworkVariables(0), ILonDataObject).ChangeFormat(m_Format.Clone(), True)
+          Dim nvs As INetworkVariable() = GetNetworkVariables()
+          If nvs IsNot Nothing Then
+            CType(nvs(0), ILonDataObject).ChangeFormat(m_Format.Clone(), True)
+          End If
           AssignDrfResourceFormat()
           OnPropertyChanged(pre)
           UpdateResourceDrivenUsers()
