@@ -93,16 +93,15 @@ Namespace Configuration.ShortStack
             m_TemporaryCloseOutput.Maximum.Value = 10
           Else
             'Reinitialize properties using associated HardwareOutput resource
-            Dim associatedResource As ShortStackHardwareOutputResource
-            ' This relies on the relation list holding the pair. If index 0 is not the close
-            ' output, index 1 is taken without checking it.
-            If Me.CloseOutput.Value = Me.GetRelationsAsSource(GetType(ShortStackHardwareOutputResource))(0).ToResource.Index Then
-              associatedResource = CType(Me.GetRelationsAsSource(GetType(ShortStackHardwareOutputResource))(0).ToResource, ShortStackHardwareOutputResource)
+            ' The linked output whose index matches CloseOutput is used. If none matches, the
+            ' default values are used.
+            Dim associatedResource As ShortStackHardwareOutputResource = GetHardwareOutputResource(CInt(Me.CloseOutput.Value))
+            If associatedResource Is Nothing Then
+              m_TemporaryCloseOutput.Maximum.Value = 10
             Else
-              associatedResource = CType(Me.GetRelationsAsSource(GetType(ShortStackHardwareOutputResource))(1).ToResource, ShortStackHardwareOutputResource)
+              m_TemporaryCloseOutput.CopyFrom(associatedResource)
+              m_TemporaryCloseOutput.Name = associatedResource.Name
             End If
-            m_TemporaryCloseOutput.CopyFrom(associatedResource)
-            m_TemporaryCloseOutput.Name = associatedResource.Name
           End If
         End If
         Return m_TemporaryCloseOutput
@@ -124,16 +123,14 @@ Namespace Configuration.ShortStack
             m_TemporaryOpenOutput.Maximum.Value = 10
           Else
             'Reinitialize properties using associated HardwareOutput resource
-            Dim associatedResource As ShortStackHardwareOutputResource
-            ' Same rule as for the close output. If relation 0 does not match OpenOutput, relation
-            ' 1 is used.
-            If Me.OpenOutput.Value = Me.GetRelationsAsSource(GetType(ShortStackHardwareOutputResource))(0).ToResource.Index Then
-              associatedResource = CType(Me.GetRelationsAsSource(GetType(ShortStackHardwareOutputResource))(0).ToResource, ShortStackHardwareOutputResource)
+            ' Same rule as for the close output, with the linked output matching OpenOutput.
+            Dim associatedResource As ShortStackHardwareOutputResource = GetHardwareOutputResource(CInt(Me.OpenOutput.Value))
+            If associatedResource Is Nothing Then
+              m_TemporaryOpenOutput.Maximum.Value = 10
             Else
-              associatedResource = CType(Me.GetRelationsAsSource(GetType(ShortStackHardwareOutputResource))(1).ToResource, ShortStackHardwareOutputResource)
+              m_TemporaryOpenOutput.CopyFrom(associatedResource)
+              m_TemporaryOpenOutput.Name = associatedResource.Name
             End If
-            m_TemporaryOpenOutput.CopyFrom(associatedResource)
-            m_TemporaryOpenOutput.Name = associatedResource.Name
           End If
         End If
         Return m_TemporaryOpenOutput
@@ -288,7 +285,7 @@ Namespace Configuration.ShortStack
             openHR = CType(outputFR.Project.ResourceManager.CreateInactiveResource(GetType(ShortStackHardwareOutputResource), CInt(OpenOutput.Value)), ShortStackHardwareOutputResource)
             closeHR = CType(outputFR.Project.ResourceManager.CreateInactiveResource(GetType(ShortStackHardwareOutputResource), CInt(CloseOutput.Value)), ShortStackHardwareOutputResource)
           Catch ex As Exception
-
+            openHR = Nothing
           End Try
           If openHR IsNot Nothing AndAlso Not openHR.Active Then
             outputFR.OpenOutput.Value = Me.OpenOutput.Value
@@ -302,6 +299,9 @@ Namespace Configuration.ShortStack
         outputFR.DriveTime.Value = Me.DriveTime.Value
         outputFR.ResyncDeadBand.Value = Me.ResyncDeadBand.Value
         outputFR.Direction.Value = Me.Direction.Value
+        outputFR.Options.Bits(0).Value = Me.Options.Bits(0).Value
+        outputFR.Options.Bits(1).Value = Me.Options.Bits(1).Value
+        outputFR.OutputSource.Value = Me.OutputSource.Value
         outputFR.OpenOutputName.Value = Me.OpenOutputName.Value
         outputFR.CloseOutputName.Value = Me.CloseOutputName.Value
 
