@@ -234,7 +234,7 @@ Namespace Configuration.ShortStack
 		''' </summary>
 		Public Function GetPortRegisterIndex(ByVal name As String) As Integer
 			If DataType = GenericExtensionRegisterDataType.Bit OrElse DataType = GenericExtensionRegisterDataType.Update Then
-				For Each gxbt As GenericExtensionBitfieldInfo In Me.m_RegisterResourceInfo.Bitfields
+				For Each gxbt As GenericExtensionBitfieldInfo In Me.RegisterResourceInfo.Bitfields
 					If gxbt.Name.Equals(name) Then
 						Return (((gxbt.Length And &HF)) Or (gxbt.Offset << 4 And &HF0) Or (Index << 8 And &HFF00))
 					End If
