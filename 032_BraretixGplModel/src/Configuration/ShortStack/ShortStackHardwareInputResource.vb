@@ -133,7 +133,10 @@ Namespace Configuration.ShortStack
 
                     ' The NV output is switched to the new format before the resource format and
                     ' the conversion values are derived from it.
-                    DirectCast(GetNetworkVariableOutput(), ILonDataObject).ChangeFormat(m_Format.Clone(), True)
+                    Dim nvOutput As INetworkVariable = GetNetworkVariableOutput()
+                    If nvOutput IsNot Nothing Then
+                        DirectCast(nvOutput, ILonDataObject).ChangeFormat(m_Format.Clone(), True)
+                    End If
                     AssignResourceFormat()
 
                     UpdateResourceDrivenUsers()
@@ -615,7 +618,8 @@ Namespace Configuration.ShortStack
         Private Function IsConfigurationSupported(resource As ConfigurableResource) As Boolean
 
             Dim hardwareInputFeatures As HardwareInputFeatures = HardwareInputFeatures.None
-            If Not TryGetHardwareInputFeatures(hardwareInputFeatures) Then
+            Dim targetInput As ShortStackHardwareInputResource = If(TryCast(resource, ShortStackHardwareInputResource), Me)
+            If Not targetInput.TryGetHardwareInputFeatures(hardwareInputFeatures) Then
                 Return False
             End If
 
