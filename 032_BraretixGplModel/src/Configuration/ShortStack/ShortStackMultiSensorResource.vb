@@ -260,11 +260,13 @@ Namespace Configuration.ShortStack
                 nv.Refresh()
             End If
 
-            ' Field position is NumberOfValuesPerNV + Index * N + NetworkValueType, where N is the
-            ' number of MultiSensorNetworkValueType members. For example, with 1 value per
-            ' variable, Index 2 and type 0, the field is 1 + 2N.
-            Dim dataIndex As Integer = GetCommonResource().NumberOfValuesPerNV
-            dataIndex += CInt(Index) * System.Enum.GetValues(GetType(MultiSensorNetworkValueType)).Length
+            ' Field position is NumberOfValuesPerNV + slot * N + NetworkValueType, where N is the
+            ' number of MultiSensorNetworkValueType members and the slot wraps as in Read. For
+            ' example, with limits 4 and 8, Index 5 and type 0, the field is 8 + N.
+            Dim maxResourcePerNv As Integer = DevicePlatform.GetMaximumNumberOfResource(Me.GetType)
+            Dim numberOfValuesPerNV As Integer = GetCommonResource().NumberOfValuesPerNV
+            Dim dataIndex As Integer = numberOfValuesPerNV
+            dataIndex += (Index Mod Math.Min(maxResourcePerNv, numberOfValuesPerNV)) * System.Enum.GetValues(GetType(MultiSensorNetworkValueType)).Length
             dataIndex += CInt(NetworkValueType)
             Return CBool(nv.RootFieldNode.Nodes(dataIndex).Value)
         End Function
