@@ -69,10 +69,12 @@ Namespace Configuration.ShortStack
     Protected Overrides Sub GetObjectData(ByVal info As System.Runtime.Serialization.SerializationInfo, ByVal context As System.Runtime.Serialization.StreamingContext)
       MyBase.GetObjectData(info, context)
 
-      ' The type and format fields are not serialized, so they are saved by their full names and
-      ' rebuilt from them on load.
-      info.AddValue("Type", m_type.FullTypeName)
-      info.AddValue("Format", m_format.FullFormatName)
+      ' The type and format fields are not serialized, so, when a type is set, they are saved by
+      ' their full names and rebuilt from them on load.
+      If m_type IsNot Nothing Then
+        info.AddValue("Type", m_type.FullTypeName)
+        info.AddValue("Format", m_format.FullFormatName)
+      End If
     End Sub
 
     Protected Overrides Sub SetObjectData(ByVal info As System.Runtime.Serialization.SerializationInfo)
