@@ -287,7 +287,9 @@ Namespace Configuration.ShortStack
         End Function
 
         Private Function GetNetworkVariablesWithNames() As Dictionary(Of INetworkVariable, String) Implements INetworkVariableChangeableName.GetNetworkVariablesWithNames
-            Return New Dictionary(Of INetworkVariable, String) From {{GetNetworkVariables()(0), NetworkName.Value}}
+            Dim nvar = GetNetworkVariables()(0)
+            If nvar Is Nothing Then Return New Dictionary(Of INetworkVariable, String)
+            Return New Dictionary(Of INetworkVariable, String) From {{nvar, NetworkName.Value}}
         End Function
 
         Private Sub InitializeNetworkVariable()
@@ -645,6 +647,8 @@ Namespace Configuration.ShortStack
         End Function
 
         Private Function GetNetworkVariableUnit(targetedSystem As MeasurementSystem, fromNvFormat As TypeFormatInfo) As Units.Unit
+            If fromNvFormat Is Nothing Then Return Nothing
+
             ' The clone keeps the stored Format unchanged while converting to the targeted system.
             If fromNvFormat.ConversionInfo.MeasurementSystem <> targetedSystem Then
                 fromNvFormat = fromNvFormat.Clone()
