@@ -155,9 +155,10 @@ Public Class ShortStackSmartButtonResource
       CType(nv, Network.Data.Lon.ILonDataObject).Refresh()
     End If
 
-    Dim singleResourceIndex = GetCommonResource.NumberOfValuesPerNV
-    singleResourceIndex += Index * SmartButtonNetworkValueType.GetValues(GetType(SmartButtonNetworkValueType)).Length
-    singleResourceIndex += NetworkValueType
+    Dim revisedIndex As Integer = Math.Min(DevicePlatform.GetMaximumNumberOfResource(Me.GetType()), GetCommonResource.NumberOfValuesPerNV)
+    Dim singleResourceIndex = Me.Index Mod revisedIndex
+    singleResourceIndex *= SmartButtonNetworkValueType.GetValues(GetType(SmartButtonNetworkValueType)).Length
+    singleResourceIndex += GetCommonResource.NumberOfValuesPerNV + NetworkValueType
 
     Return CType(CType(nv, Network.Data.Lon.ILonDataObject).RootFieldNode.Nodes(singleResourceIndex), ObjectProperty).Value
   End Function
