@@ -270,7 +270,7 @@ Namespace Configuration.ShortStack
 
 			Dim code = compiler.Output.ByteCode
 
-			m_CurrentDataChunk.Write(code)
+			WriteDataToChunk(code, entry, 0, m_CurrentDataChunk IsNot Nothing AndAlso m_CurrentDataChunk.FileId <> entry.FileId)
 
 			' Note: no need to set the compilation delta NV because it is included in the memory map as a constant resource
 
@@ -283,12 +283,12 @@ Namespace Configuration.ShortStack
 				buffer(index) = &HFF
 			Next
 
-			m_CurrentDataChunk.Write(buffer)
+			WriteDataToChunk(buffer, entry, 0, False)
 		End Sub
 
 		Private Sub WriteProgramProperties(entry As MemoryMapEntry)
 			Dim data As Byte() = (CType(CType(Platform, ShortStackPlatform).ProjectInformation, ShortStackProjectInformation).GetProgramPropertiesBinaryData(ResourceManager.Project))
-			m_CurrentDataChunk.Write(data)
+			WriteDataToChunk(data, entry, 0, m_CurrentDataChunk IsNot Nothing AndAlso m_CurrentDataChunk.FileId <> entry.FileId)
 		End Sub
 
 		Private Sub OnDownloadDataChunksToDevice(manager As SynchronizationManager, syncTask As SynchronizationTaskInfo)
@@ -623,10 +623,12 @@ Namespace Configuration.ShortStack
 
 			' State refresh is paused for the duration of the export and restarted after it.
 			m_Log.Trace("Backuping code to the device...")
-			Platform.ExportProjectToDevice(manager.ResourceManager.Project, False)
-
-			' restart the state refresh mechanism
-			Platform.StartStateRefresh()
+			Try
+				Platform.ExportProjectToDevice(manager.ResourceManager.Project, False)
+			Finally
+				' restart the state refresh mechanism
+				Platform.StartStateRefresh()
+			End Try
 		End Sub
 
 		Private Sub OnDownloadGeneralValues(manager As SynchronizationManager, syncTask As SynchronizationTaskInfo)
