@@ -41,8 +41,7 @@ Namespace Configuration.ShortStack
 
         ''' <summary>
         ''' These values are kept until a telegram is parsed. An RSSI of -255 means the payload
-        ''' carried none. Only ESP3 parsing touches RSSI, so ESP2 telegrams leave the previous
-        ''' value.
+        ''' carried none. ESP2 telegrams carry no RSSI, so ESP2 parsing resets it to -255.
         ''' </summary>
         Private m_ModuleId As String = "00000000"
         Private m_EquipmentProfile As Integer = 0
@@ -223,6 +222,9 @@ Namespace Configuration.ShortStack
         ''' the event.
         ''' </summary>
         Private Sub ParseESP2LearnedData()
+            ' ESP2 telegrams carry no RSSI
+            Me.m_RSSI = -255
+
             ' Evaluate the learn data
             Select Case Me.LearnedData(0)
                 Case &H8 ' ESP2 : HRC not encapsulated / ERP1 : 4BS teach-in query not encapsulated
