@@ -554,7 +554,7 @@ Namespace Configuration.ShortStack.ViewModel
                 If .Contains("CovIncrement") Then
                     ' This property is optional, so it is checked for before use; its operational
                     ' state also depends on the signal type and on the action.
-                    Dim digitalDisabled As Boolean = Me.SignalType.Value <> OutputSignalType.Digital OrElse Not (Me.SignalType.Value = OutputSignalType.Pulse)
+                    Dim digitalDisabled As Boolean = Me.SignalType.Value = OutputSignalType.Digital OrElse Me.SignalType.Value = OutputSignalType.Pulse
                     .Item("CovIncrement").AddAttribute(New OperationalAttribute(operational AndAlso Not digitalDisabled))
                 End If
 
