@@ -538,6 +538,8 @@ Namespace Configuration.ShortStack.ViewModel
                 e.Element.UsernameFilterDelegate = AddressOf Me.OnFilterUsername
                 e.Element.PasswordValidatorDelegate = AddressOf Me.OnValidatePassword
                 AddHandler e.Element.PropertyChanged, AddressOf Me.OnUserPropertyChanged
+                Me.LcdScreenCustomResource.ConfigHolder.UsePasswords = True
+                Me.RefreshAccessRightFromModelResource(e.Element.AccessRight.Value, e.Element.Password.Value)
             Finally
                 Me.m_ManualChange = False
             End Try
