@@ -34,7 +34,7 @@ Namespace Configuration.ShortStack.ViewModel
 
         Protected ReadOnly Property Enums As Dictionary(Of String, Dictionary(Of Double, String))
             Get
-                ' Created on first access. OnQueryEnumMembers reads the field directly instead.
+                ' Created on first access. OnQueryEnumMembers goes through this property first.
                 If m_Enums Is Nothing Then m_Enums = New Dictionary(Of String, Dictionary(Of Double, String))
                 Return m_Enums
             End Get
@@ -279,7 +279,7 @@ Namespace Configuration.ShortStack.ViewModel
             Dim enumerationValue As Dictionary(Of Double, String)
 
             ' Properties without recorded enumeration values get an empty list.
-            If Me.m_Enums.ContainsKey(prop.Name) Then
+            If Me.Enums.ContainsKey(prop.Name) Then
                 enumerationValue = Me.m_Enums(prop.Name)
 
                 For Each key As Double In enumerationValue.Keys
