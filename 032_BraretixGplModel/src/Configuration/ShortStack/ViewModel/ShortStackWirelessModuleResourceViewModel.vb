@@ -149,9 +149,11 @@ Namespace Configuration.ShortStack.ViewModel
 		Private Function OnQueryEnumMembers(ByVal prop As ObjectProperty) As List(Of PropertyEnumMember)
 			Dim enumMembers As New List(Of PropertyEnumMember)
 
-            For Each de As Double In Me.m_EnumerationValues.Keys
-                enumMembers.Add(New PropertyEnumMember(de, Me.m_EnumerationValues(de)))
-            Next
+            If Me.m_EnumerationValues IsNot Nothing Then
+                For Each de As Double In Me.m_EnumerationValues.Keys
+                    enumMembers.Add(New PropertyEnumMember(de, Me.m_EnumerationValues(de)))
+                Next
+            End If
 			Return enumMembers
         End Function
 
