@@ -25,8 +25,14 @@ Namespace Configuration
         Public Overrides ReadOnly Property BinarySize() As Integer
             Get
                 If Me.m_NumberOfCharacters = -1 Then
-                    ' In variable mode the size follows the current text length in characters.
-                    Return Me.m_Value.Length
+                    ' In variable mode the size follows the current text length in encoded bytes.
+                    If String.IsNullOrEmpty(Me.m_Value) Then
+                        Return 0
+                    ElseIf Me.m_Encoding = CharacterEncoding.UTF8 Then
+                        Return System.Text.Encoding.UTF8.GetByteCount(Me.m_Value)
+                    Else
+                        Return System.Text.Encoding.ASCII.GetByteCount(Me.m_Value)
+                    End If
                 Else
                     Return Me.m_NumberOfCharacters
                 End If
