@@ -131,7 +131,7 @@ Namespace Configuration
             ' appending was requested, and the name has no extension yet. So "Templates\Pump"
             ' gives "...\Templates\Pump" plus TemplateExtension, while the folder
             ' "Templates\Pumps" stays as it is.
-            Dim isTemplateDirectory As Boolean = Me.IsTemplateDirectory(templateName + If(appendTemplateExtension, Me.TemplateExtension, String.Empty))
+            Dim isTemplateDirectory As Boolean = Me.IsTemplateDirectory(templateName)
             Dim endsWithTempalteExtension As Boolean = Path.GetExtension(absoluteTemplateName) IsNot String.Empty
 
             Return absoluteTemplateName + If(Not isTemplateDirectory AndAlso appendTemplateExtension AndAlso Not endsWithTempalteExtension, Me.TemplateExtension, String.Empty)
