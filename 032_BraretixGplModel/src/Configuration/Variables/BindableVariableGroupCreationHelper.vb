@@ -104,7 +104,7 @@ Namespace Configuration.Variables
                         group.ChildNodes.Add(newVariable)
                     End If
                     'we need to set the binding rule
-                    Dim b As VariablePropertyBindingRule = DirectCast(group.GetVariableBindingRule(newVariable.Name.Value), VariablePropertyBindingRule)
+                    Dim b As VariablePropertyBindingRule = DirectCast(If(mergeInParent AndAlso targetVariableGroup IsNot Nothing, targetVariableGroup, group).GetVariableBindingRule(newVariable.Name.Value), VariablePropertyBindingRule)
                     If b IsNot Nothing Then
                         b.PropertyPath.Value = query
                     End If
