@@ -253,10 +253,10 @@ Namespace Configuration.Variables
             GetType(Decimal)}
 
         Private Function AdaptValuePropertyToValueType(ByVal targetType As Type) As Boolean
-            ' newValueKind tells whether the current Value property is a PropertyWithUnits(Of
-            ' Object). existingValueKind tells whether the target type is numeric, and numeric
-            ' types get a property with units.
-            Dim newValueKind As Boolean = (TypeOf Me.Value Is PropertyWithUnits(Of Object))
+            ' newValueKind tells whether the current Value property is a property with units
+            ' (IPropertyWithUnits). existingValueKind tells whether the target type is numeric, and
+            ' numeric types get a property with units.
+            Dim newValueKind As Boolean = (TypeOf Me.Value Is IPropertyWithUnits)
             Dim existingValueKind = If(targetType IsNot Nothing, NumericTypes.Contains(targetType), False)
             Dim hasPropertyChanged As Boolean
 
@@ -664,8 +664,8 @@ Namespace Configuration.Variables
             RefreshUseRangeAttributes(action)
             RefreshMinimumAttributes(action)
             RefreshMaximumAttributes(action)
-            RefreshUseMaxLengthAttributes(AttributeAction.Assign)
-            RefreshMaxLengthAttributes(AttributeAction.Assign)
+            RefreshUseMaxLengthAttributes(action)
+            RefreshMaxLengthAttributes(action)
             RefreshUsePrecisionAttributes(action)
             RefreshPrecisionAttributes(action)
             RefreshUseUnitsAttributes(action)
@@ -1240,7 +1240,7 @@ Namespace Configuration.Variables
             ManualChange = True
             Try
                 'Create a new enum member
-                Dim newEnumValue As Integer = If(Me.EnumMembers.Value.Count > 0, GetNextEnumValue(CInt(If(Single.IsNaN(Me.EnumMembers.Value(index - 1).Value.Value), index, Me.EnumMembers.Value(index - 1).Value.Value + 1))), index)
+                Dim newEnumValue As Integer = If(Me.EnumMembers.Value.Count > 0 AndAlso index > 0, GetNextEnumValue(CInt(If(Single.IsNaN(Me.EnumMembers.Value(index - 1).Value.Value), index, Me.EnumMembers.Value(index - 1).Value.Value + 1))), GetNextEnumValue(index))
                 Dim newEnumMember As New VariableEnumMember("Member" & newEnumValue, newEnumValue)
 
                 'Add or insert the newly created enum member in the list of enum members of the variable
