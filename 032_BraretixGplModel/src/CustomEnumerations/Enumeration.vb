@@ -339,14 +339,14 @@ Namespace CustomEnumerations
             Dim patternEnum As String = String.Empty
 
             patternEnum += "\s*"
-            patternEnum += "((?<ManagerKey>[^\(\¤)]*)¤)?"
+            patternEnum += "((?<ManagerKey>[^\(\¤)]*)¤(?=[^\(\¤)]*¤))?"
             patternEnum += "((?<EnumKey>[^\(\¤)]*)¤)?"
             patternEnum += "(?<EnumName>[^\(\)]*)\("
 
             ' Each Range capture has exactly one RangeStart, RangeEnd and RangeText capture, and
             ' each Fixed capture one Value and Text. The same index therefore walks them in step.
-            patternEnum += "((?<Member>(?<Range>\s*s=(?<RangeStart>-?\d*\.?\d*)\s*,\s*e=(?<RangeEnd>-?\d*\.?\d*)\s*,\s*t=(?<RangeText>[^\|\)]*))" + _
-                           "|(?<Fixed>\s*v=(?<Value>-?\d*\.?\d*)\s*,\s*t=(?<Text>[^\|\)]*)))(\||\)))*"
+            patternEnum += "((?<Member>(?<Range>\s*s=(?<RangeStart>(?:-?\d*\.?\d*(?:E[+-]?\d+)?|-?Infinity|NaN))\s*,\s*e=(?<RangeEnd>(?:-?\d*\.?\d*(?:E[+-]?\d+)?|-?Infinity|NaN))\s*,\s*t=(?<RangeText>[^\|\)]*))" + _
+                           "|(?<Fixed>\s*v=(?<Value>(?:-?\d*\.?\d*(?:E[+-]?\d+)?|-?Infinity|NaN))\s*,\s*t=(?<Text>[^\|\)]*)))(\||\)))*"
 
             Try
 
