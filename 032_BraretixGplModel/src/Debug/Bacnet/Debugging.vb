@@ -41,6 +41,7 @@ Namespace Debug.Bacnet
         Private m_ReadFileThread As Threading.Thread
         Private m_LastDebugPointReceivedDate As Date
         Private m_CurrentNumberOfLoopsWithoutDebug As Integer
+        Private ReadOnly m_StateLock As New Object
 
         Private m_DebugRefreshTime As Double = 1
         Private m_IntervalMode As DebugIntervalMode = DebugIntervalMode.LoopCount
@@ -189,10 +190,14 @@ Namespace Debug.Bacnet
 
 
         Public Overrides Sub StopDebugging()
-            If Me.m_Active Then
+            Dim stopping As Boolean
+            SyncLock Me.m_StateLock
+                stopping = Me.m_Active
+                Me.m_Active = False
+            End SyncLock
+            If stopping Then
                 ' Clearing m_Active first keeps a concurrent SendStartDebugMessage from restarting
                 ' the timer.
-                Me.m_Active = False
                 Me.m_Paused = False
 
                 Me.m_KeepAliveTimer.Stop()
@@ -214,17 +219,21 @@ Namespace Debug.Bacnet
                 ' Pause tells the device to stop but keeps the monitor and handler, so records
                 ' still arriving are processed.
                 Me.SendStopDebugMessage()
-                Me.m_KeepAliveTimer.Stop()
-                Me.m_Paused = True
+                SyncLock Me.m_StateLock
+                    Me.m_KeepAliveTimer.Stop()
+                    Me.m_Paused = True
+                End SyncLock
             End If
         End Sub
 
         Public Overrides Sub ResumeDebugging()
             If Me.m_Paused Then
                 Me.SendStartDebugMessage()
-                Me.m_KeepAliveTimer.Start()
-                Me.m_Paused = False
-                Me.m_Active = True
+                If Me.m_Active Then
+                    Me.m_KeepAliveTimer.Start()
+                    Me.m_Paused = False
+                    Me.m_Active = True
+                End If
             End If
         End Sub
 
@@ -331,9 +340,11 @@ Namespace Debug.Bacnet
                 End If
             End Try
 
-            If Me.m_Active Then
-                Me.m_KeepAliveTimer.Start()
-            End If
+            SyncLock Me.m_StateLock
+                If Me.m_Active AndAlso Not Me.m_Paused Then
+                    Me.m_KeepAliveTimer.Start()
+                End If
+            End SyncLock
         End Sub
 
         Private Sub SendStopDebugMessage()
