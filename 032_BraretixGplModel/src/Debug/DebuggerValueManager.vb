@@ -42,7 +42,7 @@ Namespace Debug
 
             Me.m_Cache.TryGetValue(point.Output, pointValue)
             If pointValue IsNot Nothing Then
-                If Double.IsNaN(pointValue.NumericValue) AndAlso Double.IsNaN(value) Then
+                If pointValue.Format = point.Output.Format AndAlso Double.IsNaN(pointValue.NumericValue) AndAlso Double.IsNaN(value) Then
                     propagateValue = False
                 ElseIf pointValue.Format = point.Output.Format AndAlso pointValue.NumericValue = value Then
                     propagateValue = False
