@@ -27,6 +27,7 @@ Namespace Debug
         ''' SynchronizingObject is set, so Elapsed runs on a thread-pool thread.
         ''' </summary>
         Private WithEvents m_StatusTimer As System.Timers.Timer = New System.Timers.Timer(1000)
+        Private ReadOnly m_StatusLock As New Object()
 
         ''' <summary>
         ''' Indicates whether debugging is currently active
@@ -255,8 +256,10 @@ Namespace Debug
                 Next
 
                 'Stop monitoring state changes
-                m_StatusTimer.Stop()
-                UpdateStatus(DebuggerStatus.NotStarted)
+                SyncLock m_StatusLock
+                    m_StatusTimer.Stop()
+                    UpdateStatus(DebuggerStatus.NotStarted)
+                End SyncLock
 
                 'Reinitialize all values
                 m_ValueManager.Reinitialize()
@@ -332,25 +335,27 @@ Namespace Debug
 
         Private Sub m_StatusTimer_Elapsed(ByVal sender As Object, ByVal e As ElapsedEventArgs) Handles m_StatusTimer.Elapsed
             'Only update if the debugger is still active
-            If Not Me.Active Then
-                ' The timer stops itself once Active turns False, which also happens on pause for
-                ' a debugger whose Active excludes pausing.
-                m_StatusTimer.Stop()
-            Else
-                ' Thresholds on the age of the last event: over 10,000 ms gives RunningNoUpdates,
-                ' over 5,000 ms RunningSlowUpdates, otherwise RunningNormal. With 1-second ticks,
-                ' 7 s of silence reads as slow and 12 s as no updates; each change shows up to a
-                ' tick late.
-                If Date.Now.Subtract(m_LastValueReceivedDate).TotalMilliseconds > 2 * 5000 Then
-                    'No value updates for at least 10 seconds = 2 intervals
-                    UpdateStatus(DebuggerStatus.RunningNoUpdates)
-                ElseIf Date.Now.Subtract(m_LastValueReceivedDate).TotalMilliseconds > 5000 Then
-                    'One update missing for 5 seconds
-                    UpdateStatus(DebuggerStatus.RunningSlowUpdates)
+            SyncLock m_StatusLock
+                If Not Me.Active OrElse Not m_StatusTimer.Enabled Then
+                    ' The timer stops itself once Active turns False, which also happens on pause for
+                    ' a debugger whose Active excludes pausing.
+                    m_StatusTimer.Stop()
                 Else
-                    UpdateStatus(DebuggerStatus.RunningNormal)
+                    ' Thresholds on the age of the last event: over 10,000 ms gives RunningNoUpdates,
+                    ' over 5,000 ms RunningSlowUpdates, otherwise RunningNormal. With 1-second ticks,
+                    ' 7 s of silence reads as slow and 12 s as no updates; each change shows up to a
+                    ' tick late.
+                    If Date.Now.Subtract(m_LastValueReceivedDate).TotalMilliseconds > 2 * 5000 Then
+                        'No value updates for at least 10 seconds = 2 intervals
+                        UpdateStatus(DebuggerStatus.RunningNoUpdates)
+                    ElseIf Date.Now.Subtract(m_LastValueReceivedDate).TotalMilliseconds > 5000 Then
+                        'One update missing for 5 seconds
+                        UpdateStatus(DebuggerStatus.RunningSlowUpdates)
+                    Else
+                        UpdateStatus(DebuggerStatus.RunningNormal)
+                    End If
                 End If
-            End If
+            End SyncLock
         End Sub
 
         ''' <summary>
@@ -432,9 +437,9 @@ Namespace Debug
                 ' outside the Int32 range. X2 pads to at least two digits, so 5 gives "05"; a
                 ' negative Int32 formats as eight digits of two's complement.
                 Dim result As String = String.Format("{0:X2}", CInt(value))
-                ' Seven or eight digits lose their first two: -1 formats as "FFFFFFFF", is trimmed
+                ' Negative values lose their first two digits: -1 formats as "FFFFFFFF", is trimmed
                 ' to "FFFFFF" and shown as "0xFFFFFF".
-                If result.Length > 2 * 3 Then
+                If result.Length > 2 * 3 AndAlso value < 0 Then
                     'Do not display extra bytes. This can happen on devices with "unsigned" values that return a
                     'negative value if the last received value was over the allowed range.
                     result = result.Substring(2 * 1)
