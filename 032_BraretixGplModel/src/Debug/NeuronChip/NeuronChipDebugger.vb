@@ -208,9 +208,11 @@ Namespace Debug.NeuronChip
         Public Overrides Sub ResumeDebugging()
             If m_Paused Then
                 SendStartDebugMessage()
-                m_KeepAliveTimer.Start()
-                m_Paused = False
-                m_Active = True
+                If m_Active Then
+                    m_KeepAliveTimer.Start()
+                    m_Paused = False
+                    m_Active = True
+                End If
             End If
         End Sub
 
