@@ -7,10 +7,10 @@ Namespace Debug.ShortStack
         Inherits WritableSection
 
         ''' <summary>
-        ''' Stored as an Integer with a default of 1 when the attribute is absent; the accessor
+        ''' Stored as a Single with a default of 1 when the attribute is absent; the accessor
         ''' exposes it as Single.
         ''' </summary>
-        Private Shared _DebuggerTimeInterval As New ConfigurationProperty("debuggerTimeInterval", GetType(Integer), 1)
+        Private Shared _DebuggerTimeInterval As New ConfigurationProperty("debuggerTimeInterval", GetType(Single), 1.0F)
 
         <ConfigurationProperty("debuggerTimeInterval")> _
         Public Property DebuggerTimeInterval() As Single
