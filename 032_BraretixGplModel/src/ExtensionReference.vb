@@ -25,7 +25,7 @@ Public Class ExtensionReference
         Using fileStream As New FileStream(AssemblyLocation, FileMode.Open, FileAccess.Read)
             Using memStream As New MemoryStream()
                 CompressStreamToZip(fileStream, memStream)
-                Data = memStream.GetBuffer()
+                Data = memStream.ToArray()
             End Using
         End Using
     End Sub
