@@ -169,9 +169,15 @@ Public Class ObjectPropertyInfo
 
     Public Overridable Function CanResetValue(ByVal onObject As Object) As Boolean
         If m_UseDefaultIsSet Then
-            ' Uses VB late-bound inequality, so boxed values compare by value, e.g. 10 and 10
-            ' count as equal. With no default set, a reset is always offered.
-            Return GetValue(onObject) <> DefaultValue
+            ' Uses VB late-bound inequality for convertible values, so boxed values compare by
+            ' value, e.g. 10 and 10 count as equal; other types compare with Object.Equals.
+            ' With no default set, a reset is always offered.
+            Dim current As Object = GetValue(onObject)
+            If (current Is Nothing OrElse TypeOf current Is IConvertible) AndAlso
+               (DefaultValue Is Nothing OrElse TypeOf DefaultValue Is IConvertible) Then
+                Return current <> DefaultValue
+            End If
+            Return Not Object.Equals(current, DefaultValue)
         Else
             Return True
         End If
