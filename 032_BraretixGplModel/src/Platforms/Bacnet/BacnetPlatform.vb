@@ -841,7 +841,7 @@ Namespace Platforms.Bacnet
 
                 ' The comparison ignores case, so "AB12" and "ab12" count as the same model and no
                 ' change is made.
-                If Not String.Equals(modelId, deviceInfoModelId, StringComparison.InvariantCultureIgnoreCase) Then
+                If deviceInfoService IsNot Nothing AndAlso Not String.Equals(modelId, deviceInfoModelId, StringComparison.InvariantCultureIgnoreCase) Then
                     ErrorManager.LogMessage("The model of the device '" + Me.Device.Name + "' was incorrect. It has been changed to the correct one.", "Device model error", MessageSeverity.Warning)
                     deviceInfoService.ChangeModelId(modelId)
                 End If
