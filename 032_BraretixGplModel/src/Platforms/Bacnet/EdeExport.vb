@@ -636,6 +636,8 @@ Namespace Platforms.Bacnet
 
                     'Alarms
                     If resourceObject.ModuleAlarmsEnable.Value(type).value Then
+                        highAlarm = ""
+                        lowAlarm = ""
                         If smartVueModuleObject.AlarmParameters.LimitEnable.Properties("HighLimit").Value > 0 Then
                             'process highlimits first
                             highAlarm = String.Format(format, smartVueModuleObject.AlarmParameters.HighLimit.Value)
