@@ -344,8 +344,8 @@ Namespace Platforms.Bacnet
 
             Dim Major As Byte = VersionData(0)
             Dim Minor As Byte = VersionData(1)
-            Dim Build As Int16 = CShort(BitConverter.ToUInt16(VersionData, 2))
-            Dim Revision As Int16 = CShort(BitConverter.ToUInt16(VersionData, 4))
+            Dim Build As Int32 = BitConverter.ToUInt16(VersionData, 2)
+            Dim Revision As Int32 = BitConverter.ToUInt16(VersionData, 4)
 
             VersionValue = New Version(Major, Minor, Build, Revision)
 
