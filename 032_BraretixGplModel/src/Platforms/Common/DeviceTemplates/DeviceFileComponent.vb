@@ -20,7 +20,7 @@ Public Class DeviceFileComponent
         MyBase.New(node, template)
         ' Attributes are read through XmlTools, not the template manager, so {keyword} expressions
         ' here are kept as literal text.
-        FilePath = XmlTools.GetAttributeValue("filePath", node, 1)
+        FilePath = XmlTools.GetAttributeValue("filePath", node, String.Empty)
         UseUpdateFile = CBool(XmlTools.GetAttributeValue("useUpdateFile", node, False))
         CanCreateFile = CBool(XmlTools.GetAttributeValue("canCreateFile", node, True))
         CanDeleteFile = CBool(XmlTools.GetAttributeValue("canDeleteFile", node, True))
