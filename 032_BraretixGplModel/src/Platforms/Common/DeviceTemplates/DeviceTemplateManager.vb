@@ -59,8 +59,8 @@ Public MustInherit Class DeviceTemplateManager
         Using stream As System.IO.Stream = asm.GetManifestResourceStream(GetType(Braretix.Gpl.Model.Project).Namespace & "." & resourceName)
             Dim buffer(CInt(stream.Length - 1)) As Byte
             stream.Read(buffer, 0, buffer.Length)
-            ' The bytes are decoded as ASCII, so any non-ASCII character becomes "?".
-            xmlDefinition = System.Text.Encoding.ASCII.GetString(buffer)
+            ' The bytes are decoded as UTF-8, and a leading byte-order mark is dropped.
+            xmlDefinition = System.Text.Encoding.UTF8.GetString(buffer).TrimStart(ChrW(&HFEFF))
         End Using
         ReadDeviceTemplateDefinition(xmlDefinition)
     End Sub
