@@ -239,7 +239,7 @@ Namespace Platforms.Common.DeviceTemplates
                     m_Length = 0
                 End If
 
-                m_ElementLength = match.Groups("Length").Value
+                If match.Success Then m_ElementLength = match.Groups("Length").Value
             Else
                 ' Without "*", Quantity stays 0 and the single element spans the whole length.
                 m_Length = lengthValue
