@@ -40,7 +40,7 @@ Namespace Platforms.Common.DeviceTemplates
             Dim requirements = rawList.Split(",".ToCharArray(), StringSplitOptions.RemoveEmptyEntries)
 
             For Each requirement As String In requirements
-                m_Requirements.Add(requirement.Trim())
+                If requirement.Trim().Length > 0 Then m_Requirements.Add(requirement.Trim())
             Next
         End Sub
 
