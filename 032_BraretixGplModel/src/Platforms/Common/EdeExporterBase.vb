@@ -89,7 +89,7 @@ Namespace Platforms.Common
             If temp.Length = 0 Then Return temp.ToString
             temp(0) = CChar(temp(0).ToString.ToUpper)
             Dim i As Integer = temp.ToString.IndexOf(" ")
-            Do While i > 0 And i < temp.Length - 2
+            Do While i > 0 And i < temp.Length - 1
                 temp(i + 1) = CChar(temp(i + 1).ToString.ToUpper)
                 i = temp.ToString.IndexOf(" ", i + 1)
             Loop
@@ -137,9 +137,9 @@ Namespace Platforms.Common
         Protected Function FormatLineEDE(keyname As String, deviceInstance As String, objectName As String, objectType As String, objectInstance As String, description As String, defaultValue As String, minValue As String, maxValue As String, commandable As String, supportCOV As String, hiLimit As String, loLimit As String, stateTextReference As String, unitCode As String) As String
             ' Only these three free-text fields are wrapped in quotes when they contain the
             ' separator or a quote. All other fields are joined as passed.
-            If keyname.Contains(ListSeperator) Or keyname.Contains("""") Then keyname = """" & keyname & """"
-            If objectName.Contains(ListSeperator) Or objectName.Contains("""") Then objectName = """" & objectName & """"
-            If description.Contains(ListSeperator) Or description.Contains("""") Then description = """" & description & """"
+            If keyname.Contains(ListSeperator) Or keyname.Contains("""") Then keyname = """" & keyname.Replace("""", """""") & """"
+            If objectName.Contains(ListSeperator) Or objectName.Contains("""") Then objectName = """" & objectName.Replace("""", """""") & """"
+            If description.Contains(ListSeperator) Or description.Contains("""") Then description = """" & description.Replace("""", """""") & """"
             ' Seventeen columns in the order of the header row written in WriteEDE. The last two
             ' (vendor-specific-address, program-object-instance) are always empty.
             Return String.Join(ListSeperator,
