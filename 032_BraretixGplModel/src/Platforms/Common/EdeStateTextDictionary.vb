@@ -69,10 +69,10 @@ Namespace Platforms.Common
         Public Function GetEdeString(key As Integer, delimiter As Char) As String
             Dim EdeFormat As String = $"{key}{delimiter}"
             EdeFormat &= String.Join(delimiter, Item(key))
-            ' Arrays shorter than 3 are padded with empty columns up to MaxMemberCount. Example:
+            ' Arrays shorter than MaxMemberCount are padded with empty columns up to it. Example:
             ' with a maximum of 4, {"On","Off"} under key 3 gives "3;On;Off;;". That is 5 fields,
-            ' the same as the header. Arrays with 3 or more texts are not padded.
-            If Item(key).Count < 3 Then
+            ' the same as the header.
+            If Item(key).Count < m_MaxElementCount Then
                 EdeFormat &= New String(delimiter, m_MaxElementCount - Item(key).Count)
             End If
             Return EdeFormat
