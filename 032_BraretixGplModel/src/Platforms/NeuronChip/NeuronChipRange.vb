@@ -69,6 +69,8 @@ Namespace Platforms.NeuronChip
         Public Sub New(ByVal minValue As Double, ByVal maxValue As Double)
             MyBase.New(CType(minValue, Single), CType(maxValue, Single))
             m_ScaleA = 1
+            m_MinValueRaw = minValue
+            m_MaxValueRaw = maxValue
         End Sub
 
         ''' <summary>
