@@ -32,6 +32,8 @@ Namespace Platforms
         Private m_Device As IDevice
         Private m_SynchronizingObject As ISynchronizeInvoke
         Private WithEvents m_StateRefreshTimer As System.Timers.Timer
+        Private ReadOnly m_StateRefreshLock As New Object()
+        Private m_StateRefreshActive As Boolean
         Private m_Debugger As Debug.GplDebugger
         Private m_Compiler As Compilation.IProjectCompiler
         Private m_WorkOffline As Boolean
@@ -278,11 +280,19 @@ Namespace Platforms
         End Function
 
         Public Shared Function CreateSurrogateInstance(ByVal platform As Platform, ByVal type As System.Type) As Object
-            Return If(platform?.InheritedTypesSurrogateResolver.CreateInstance(type), type)
+            If (platform IsNot Nothing) Then
+                Return platform.InheritedTypesSurrogateResolver.CreateInstance(type)
+            Else
+                Return Activator.CreateInstance(type)
+            End If
         End Function
 
         Public Shared Function CreateSurrogateInstance(ByVal platform As Platform, ByVal type As System.Type, ByVal ParamArray args() As Object) As Object
-            Return If(platform?.InheritedTypesSurrogateResolver.CreateInstance(type, args), type)
+            If (platform IsNot Nothing) Then
+                Return platform.InheritedTypesSurrogateResolver.CreateInstance(type, args)
+            Else
+                Return Activator.CreateInstance(type, args)
+            End If
         End Function
 
         Public Shared Function CreateSurrogateInstance(Of T)(ByVal platform As Platform) As T
@@ -346,12 +356,15 @@ Namespace Platforms
         End Sub
 
         Protected Overridable Sub InternalDispose()
-            If (m_StateRefreshTimer IsNot Nothing) Then
-                ' The timer is stopped before disposal so that no further Elapsed ticks start.
-                m_StateRefreshTimer.Stop()
-                m_StateRefreshTimer.Dispose()
-                m_StateRefreshTimer = Nothing
-            End If
+            SyncLock m_StateRefreshLock
+                m_StateRefreshActive = False
+                If (m_StateRefreshTimer IsNot Nothing) Then
+                    ' The timer is stopped before disposal so that no further Elapsed ticks start.
+                    m_StateRefreshTimer.Stop()
+                    m_StateRefreshTimer.Dispose()
+                    m_StateRefreshTimer = Nothing
+                End If
+            End SyncLock
 
             ' Only services that implement IDisposable are disposed, and the list is emptied
             ' afterwards.
@@ -414,6 +427,7 @@ Namespace Platforms
                     ' Interval of the timer (shortened by a factor of 3 to increase update speed)
                     m_StateRefreshTimer.Interval = section.DeviceStateRefreshThrottleInterval / 3.0
                 End If
+                m_StateRefreshActive = True
                 m_StateRefreshTimer.Enabled = True
                 m_StateRefreshTimer.Start()
             End If
@@ -424,20 +438,26 @@ Namespace Platforms
         ''' </summary>
         ''' <remarks></remarks>
         Public Sub StopStateRefresh()
-            If (m_StateRefreshTimer IsNot Nothing) Then
-                m_StateRefreshTimer.Enabled = False
-                m_StateRefreshTimer.Stop()
-            End If
+            SyncLock m_StateRefreshLock
+                m_StateRefreshActive = False
+                If (m_StateRefreshTimer IsNot Nothing) Then
+                    m_StateRefreshTimer.Enabled = False
+                    m_StateRefreshTimer.Stop()
+                End If
+            End SyncLock
         End Sub
 
         Private Sub m_StateRefreshTimer_Elapsed(ByVal sender As Object, ByVal e As System.Timers.ElapsedEventArgs) Handles m_StateRefreshTimer.Elapsed
             ' The timer is stopped during the online check so that a slow check cannot overlap the
             ' next tick. The next tick then comes a full interval after the check ends. Elapsed
             ' runs on a thread-pool thread, since no SynchronizingObject is given to the timer.
-            m_StateRefreshTimer.Stop()
+            Dim timer As System.Timers.Timer = DirectCast(sender, System.Timers.Timer)
+            timer.Stop()
             ' The result is unused; reading DeviceIsOnline is the refresh itself.
             Dim state As Boolean = DeviceIsOnline  ' Tries to refresh the device state
-            m_StateRefreshTimer.Start()
+            SyncLock m_StateRefreshLock
+                If (m_StateRefreshActive AndAlso m_StateRefreshTimer Is timer) Then timer.Start()
+            End SyncLock
         End Sub
 
 #End Region
@@ -850,6 +870,7 @@ Namespace Platforms
                 Using memoryStream As MemoryStream = New MemoryStream()
                     ' The memory stream must have the same size as the returned data
                     memoryStream.Write(data, 0, data.Length)
+                    memoryStream.Seek(0, SeekOrigin.Begin)
                     project = Project.FromStreamAndResolve(memoryStream, Me)
                 End Using
 
