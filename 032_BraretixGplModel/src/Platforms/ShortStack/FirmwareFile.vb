@@ -176,8 +176,8 @@ Namespace Platforms.ShortStack
 
             Dim major As Byte = versionBuffer(0)
             Dim minor As Byte = versionBuffer(1)
-            Dim build As Short = CShort(BitConverter.ToUInt16(versionBuffer, 2))
-            Dim revision As Short = CShort(BitConverter.ToUInt16(versionBuffer, 4))
+            Dim build As Integer = BitConverter.ToUInt16(versionBuffer, 2)
+            Dim revision As Integer = BitConverter.ToUInt16(versionBuffer, 4)
 
             Dim firmwareVersion As Version = New Version(major, minor, build, revision)
 
