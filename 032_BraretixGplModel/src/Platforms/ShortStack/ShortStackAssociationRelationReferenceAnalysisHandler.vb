@@ -117,11 +117,13 @@ Namespace Platforms.ShortStack
 
         Protected Overrides Sub Update()
             'set the output source module number
-            Dim ioModuleNumber As Integer = Me.FloatingOutputResource.GetIOModuleNumber(Me.OpenOutput.Index)
-            ' The module number is derived from the open output's index and written only when it
-            ' differs.
-            If ioModuleNumber <> Me.FloatingOutputResource.OutputSource.Value Then
-                Me.FloatingOutputResource.OutputSource.Value = ioModuleNumber
+            If Me.OpenOutput IsNot Nothing Then
+                Dim ioModuleNumber As Integer = Me.FloatingOutputResource.GetIOModuleNumber(Me.OpenOutput.Index)
+                ' The module number is derived from the open output's index and written only when it
+                ' differs.
+                If ioModuleNumber <> Me.FloatingOutputResource.OutputSource.Value Then
+                    Me.FloatingOutputResource.OutputSource.Value = ioModuleNumber
+                End If
             End If
             Dim relations As List(Of ResourceRelationship)
 
