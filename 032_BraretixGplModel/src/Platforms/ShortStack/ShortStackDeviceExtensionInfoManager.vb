@@ -43,9 +43,14 @@ Namespace Platforms.ShortStack
         End Function
 
         Public Overrides Function GetDeviceExtensionInfo(extensionType As Common.DeviceExtensionType) As List(Of Common.DeviceExtensionInfo)
-            ' The base index is 0 here, so a legacy request uses the per-type index as the global
-            ' index.
-            Return InternalGetDeviceExtensionsInfo(extensionType, 0)
+            ' The base index is the sum of the counts of the types queried before this one in
+            ' GetAllDeviceExtensionInfo, so a legacy request uses the same global index.
+            Dim orderedTypes() As Common.DeviceExtensionType = {Common.DeviceExtensionType.RemoteIO, Common.DeviceExtensionType.ComSensor, Common.DeviceExtensionType.MultiSensor, Common.DeviceExtensionType.LightAndSunblind, Common.DeviceExtensionType.DisplayX50, Common.DeviceExtensionType.GenericExtension}
+            Dim deviceExtensionBaseIndex As Integer
+            For i As Integer = 0 To Array.IndexOf(orderedTypes, extensionType) - 1
+                deviceExtensionBaseIndex += GetNumberOfSupportedDeviceExtension(orderedTypes(i))
+            Next
+            Return InternalGetDeviceExtensionsInfo(extensionType, deviceExtensionBaseIndex)
         End Function
 
         Private Function InternalGetDeviceExtensionsInfo(deviceExtensionType As Common.DeviceExtensionType, ByRef deviceExtensionBaseIndex As Integer) As List(Of Common.DeviceExtensionInfo)
