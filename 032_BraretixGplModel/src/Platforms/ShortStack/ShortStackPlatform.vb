@@ -784,7 +784,7 @@ Namespace Platforms.ShortStack
 			' An 11-byte request: byte 0 selects the read/write memory element, the index is
 			' written from byte 1, and byte 6 holds the pointer format. The value is read as a
 			' little-endian Single from offset 7 of the filtered reply. Returns 0 when there is no
-			' reply.
+			' reply or the reply is only an error code.
 			Dim data As Byte() = New Byte(10) {}
 			data(0) = &H30 'The MEI 'read/write memory element'
 
@@ -794,7 +794,7 @@ Namespace Platforms.ShortStack
 			data(6) = &H0 'The Pointer Format
 
 			data = SendPrivateTransferMessage(ExplicitMessageType.Read, PrivateTransferService.ReadWriteMemoryElement, data)
-			If data IsNot Nothing Then
+			If data IsNot Nothing AndAlso data.Length >= 7 + 4 Then
 				Return Braretix.Shared.Tools.BinaryConverter.ToSingle(data, 7, Braretix.Shared.Tools.Endianness.LittleEndian)
 			End If
 			Return 0
