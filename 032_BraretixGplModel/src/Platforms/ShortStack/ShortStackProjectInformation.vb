@@ -245,7 +245,8 @@ Public Class ShortStackProjectInformation
 
         InfoBuffer(31) = CByte(Major)
         InfoBuffer(32) = CByte(Minor)
-        BinaryConverter.PutBytes(CShort(Build), InfoBuffer, 33, Endianness.BigEndian)
+        InfoBuffer(33) = CByte((Build >> 8) And &HFF)
+        InfoBuffer(34) = CByte(Build And &HFF)
 
         ' Date
         BinaryConverter.PutBytes(CShort(DateTime.Now.Year), InfoBuffer, 35, Endianness.BigEndian)
@@ -266,7 +267,7 @@ Public Class ShortStackProjectInformation
         Dim Entry As MemoryMapEntry = m_Platform.GetCodeBackupMemoryMapEntry
         ' Only the first four bytes, the project size, are used. The backup and compilation fields
         ' are untouched.
-        Dim data As Byte() = m_Platform.Device.GetService(Of ILonService).ReadFtpFile(Entry.FileId, Entry.FileOffset, InformationSize)
+        Dim data As Byte() = m_Platform.Device.GetService(Of ILonService).ReadFtpFile(Entry.FileId, 0, InformationSize)
         m_ProjectSize = BinaryConverter.ToInt32(data, 0, Endianness.LittleEndian)
     End Sub
 
