@@ -231,9 +231,8 @@ Namespace Platforms.ShortStack
         End Function
 
         ''' <summary>
-        ''' A failing CP write is printed to the console and skipped, and a failing display name is
-        ''' shown in a message box and skipped; a format failure or any other error is logged and
-        ''' rethrown, stopping the update.
+        ''' A failing display name is shown in a message box and skipped; a failing CP write, a
+        ''' format failure or any other error is logged and rethrown, stopping the update.
         ''' </summary>
         Private Function UpdateData(ByVal project As Project, ByVal xifManager As Xif.XifManager, ByVal dic As SortedDictionary(Of Integer, String)) As Boolean
             Dim result As Boolean = False
@@ -249,7 +248,7 @@ Namespace Platforms.ShortStack
                             ' CP values are passed in big-endian byte order.
                             xifManager.XifBuilder.SetConfigurationPropertyBinaryValue(cp, binding.ResourceProperty.GetBinaryData(Endianness.BigEndian), dic)
                         Catch ex As Exception
-                            Console.WriteLine(String.Format("Error of the cp {0} of the nv {1}: {2}.", cp.Name, resource.Name, ex.ToString))
+                            Throw New Exception(String.Format("Error of the cp {0} of the nv {1}: {2}.", cp.Name, resource.Name, ex.Message), ex)
                         End Try
                     Next
                     'Update Display Name
