@@ -477,11 +477,14 @@ Public Class ProjectProperties
                MeasurementSystem.Metric.ToString())))
 
          ' A missing element falls back to the running application's version string.
-         System.Version.TryParse( _
+         If Not System.Version.TryParse( _
             XmlTools.GetElementValue( _
                "ApplicationVersion", projectInfo, _
                GetEntryAssembly.GetName.Version.ToString), _
-               m.m_ApplicationVersion)
+               m.m_ApplicationVersion) Then
+            m.m_ApplicationVersion = _
+               CType(GetEntryAssembly.GetName.Version.Clone, Version)
+         End If
 
          Dim v As String = XmlTools.GetElementValue( _
             "Identifier", projectInfo, String.Empty)
