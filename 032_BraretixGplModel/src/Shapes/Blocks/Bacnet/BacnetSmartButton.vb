@@ -19,7 +19,7 @@ Namespace Shapes.Blocks.Bacnet
   <Serializable(), SinglePlatformRequirement("Bacnet"), SinglePlatformRequirement("Template:SmartButton"), ContextualHelp(ContextualHelpIDs.BacnetSmartButton)>
   Public Class BacnetSmartButton
     Inherits Block
-    Implements ISelfResourceManageable, ILimitedResource, IResourceDrivenContent
+    Implements ISelfResourceManageable, ILimitedResource, IResourceDrivenContent, IDynamicIOBlock
 
 #Region "ISelfResourceManageable"
 
