@@ -335,7 +335,7 @@ SinglePlatformRequirement("Debug")>
             Properties.Add(New IntegerProperty("ObjectIndex", 0, 0))
             Properties.Add(New IntegerProperty("RegisterModuleIndex", 0, 0))
             Properties.Add(New IntegerProperty("RegisterIndex", 0, 0))
-            Properties.Add(New IntegerProperty("WritePriority", 0, 0))
+            Properties.Add(New IntegerProperty("WritePriority", 14, 14))
             Properties.Add(New IntegerProperty("MemoryElement", 0, 0))
             Properties.Add(New BooleanProperty("OffsetValue", False, False))
             ' 3 sets both direction bits, matching the "Both" default.
