@@ -219,7 +219,7 @@ Namespace Shapes.Blocks.Bacnet
 
 
       If objectToEdit.Project IsNot Nothing Then
-        Dim sphereRes As SmartVueResource = CType(objectToEdit.Project.ResourceManager.CreateNextResource(GetType(SmartVueResource), Nothing), SmartVueResource)
+        Dim sphereRes As SmartVueResource = CType(objectToEdit.Project.ResourceManager.GetResourceInfo(GetType(SmartVueResource), 0, True), SmartVueResource)
         If sphereRes IsNot Nothing AndAlso sphereRes.SceneManager IsNot Nothing Then
           For Each reg As Braretix.Gpl.Model.Configuration.Common.SmartVueRegister In sphereRes.SceneManager.GetAllRegisters
             If reg.IsVisibleToUser AndAlso Not String.IsNullOrEmpty(reg.Name.Value) Then
