@@ -16,6 +16,7 @@ Namespace Shapes.Blocks.Bacnet
     Implements ILimitedResource
     Implements IPersistentValue
     Implements IResourceDrivenContent
+    Implements IDynamicIOBlock
 #Region " Update data section "
     ''' <summary>
     ''' This flag is not saved. Every constructor sets it back to True.
