@@ -145,7 +145,7 @@ Namespace Shapes.Blocks.Bacnet
   <ContextualHelp(133)> _
   Public MustInherit Class BacnetValueObject
     Inherits CollapsibleBlock
-    Implements ISelfResourceManageable, ILimitedResource, IResourceDrivenContent
+    Implements ISelfResourceManageable, ILimitedResource, IResourceDrivenContent, IDynamicIOBlock
 
 #Region " Update data section "
     ''' <summary>
