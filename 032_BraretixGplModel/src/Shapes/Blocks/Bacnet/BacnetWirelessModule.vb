@@ -292,28 +292,34 @@ Public Class BacnetWirelessModule
 	Public Function GetInputIndexFromPortName(ByVal portName As String) As Integer
 
         'See shape_wirelessmodule.cpp : GetInputIndexFromPortName()
-        'Remove the .OutOfService, .Fault, .InAlarm, .Reliability extensions, if any, to determine the input index.
+        'The .OutOfService, .Fault, .InAlarm, .Reliability extensions, if any, are matched at the end of the name to determine the input index.
+        Dim suffixMatchIndex As Integer = -1
 
-        portName = portName.Replace(OutOfServicePortSuffix, String.Empty)
-        portName = portName.Replace(FaultPortSuffix, String.Empty)
-        portName = portName.Replace(ReliabilityPortSuffix, String.Empty)
-		portName = portName.Replace(InAlarmPortSuffix, String.Empty)
-		portName = portName.Replace(AlarmValuePortSuffix, String.Empty)
-		portName = portName.Replace(AlarmSetpointPortSuffix, String.Empty)
-
-        ' Requires a bound resource. After suffix stripping, "TempFault" becomes "Temp" and is
-        ' matched case-insensitively. The Update port matches on the first input and returns its
-        ' index. Returns -1 when nothing matches or there are no inputs.
+        ' Requires a bound resource. An exact input name match wins; otherwise "TempFault" is
+        ' matched to input "Temp" plus a suffix, case-insensitively. The Update port matches on the
+        ' first input and returns its index. Returns -1 when nothing matches or there are no inputs.
         For Each wirelessInputRes As ResourceRelationship In IndexProperty.Resource.GetRelationsAsSource(GetType(BacnetWirelessInputResource))
 			Dim resWirelessInput = DirectCast(wirelessInputRes.ToResource, BacnetWirelessInputResource)
 			If String.Equals(portName, UpdatePortName, StringComparison.InvariantCultureIgnoreCase) OrElse resWirelessInput.CustomInputName.Value.Equals(portName, StringComparison.InvariantCultureIgnoreCase) Then
                 Return wirelessInputRes.ToResource.Index
             End If
+            If suffixMatchIndex = -1 AndAlso IsSuffixedPortOfInput(portName, resWirelessInput.CustomInputName.Value) Then
+                suffixMatchIndex = wirelessInputRes.ToResource.Index
+            End If
         Next
 
-        'Not found!
-        Return -1
+        'Suffixed match, or -1 when not found.
+        Return suffixMatchIndex
 
+    End Function
+
+    Private Function IsSuffixedPortOfInput(ByVal portName As String, ByVal inputName As String) As Boolean
+        For Each suffix As String In {OutOfServicePortSuffix, FaultPortSuffix, ReliabilityPortSuffix, InAlarmPortSuffix, AlarmValuePortSuffix, AlarmSetpointPortSuffix}
+            If String.Equals(portName, inputName & suffix, StringComparison.InvariantCultureIgnoreCase) Then
+                Return True
+            End If
+        Next
+        Return False
     End Function
 
     Public Function GetRSSIInputIndex() As Integer
@@ -336,26 +342,30 @@ Public Class BacnetWirelessModule
         'allow us to keep the code simple and short.
         Const omitTruth As Boolean = True
 
-        ' Select Case True takes the first case that evaluates True, in listed order. A name
-        ' containing several suffixes resolves to the earliest one. Suffix tests are
+        ' An input's own name is Standard first. Select Case True takes the first case that
+        ' evaluates True, in listed order. Suffix tests look only at the end of the name and are
         ' case-sensitive, while Update and RSSI compare case-insensitively.
+        If IsInputValuePortName(portName) Then
+            Return BacnetWirelessModulePortType.Standard
+        End If
+
         Select Case omitTruth
-            Case portName.Contains(OutOfServicePortSuffix)
+            Case portName.EndsWith(OutOfServicePortSuffix, StringComparison.Ordinal)
                 Return BacnetWirelessModulePortType.OutOfService
 
-            Case portName.Contains(FaultPortSuffix)
+            Case portName.EndsWith(FaultPortSuffix, StringComparison.Ordinal)
                 Return BacnetWirelessModulePortType.Fault
 
-            Case portName.Contains(ReliabilityPortSuffix)
+            Case portName.EndsWith(ReliabilityPortSuffix, StringComparison.Ordinal)
                 Return BacnetWirelessModulePortType.Reliability
 
-            Case portName.Contains(InAlarmPortSuffix)
+            Case portName.EndsWith(InAlarmPortSuffix, StringComparison.Ordinal)
                 Return BacnetWirelessModulePortType.InAlarm
 
-			Case portName.Contains(AlarmValuePortSuffix)
+			Case portName.EndsWith(AlarmValuePortSuffix, StringComparison.Ordinal)
 				Return BacnetWirelessModulePortType.AlarmValue
 
-			Case portName.Contains(AlarmSetpointPortSuffix)
+			Case portName.EndsWith(AlarmSetpointPortSuffix, StringComparison.Ordinal)
                 Return BacnetWirelessModulePortType.AlarmSetpoint
 
             Case String.Equals(portName, UpdatePortName, StringComparison.InvariantCultureIgnoreCase)
@@ -368,6 +378,18 @@ Public Class BacnetWirelessModule
         ' Any other name, including an input's primary value port, is Standard.
         Return BacnetWirelessModulePortType.Standard
 
+    End Function
+
+    Private Function IsInputValuePortName(ByVal portName As String) As Boolean
+        If IndexProperty.Resource Is Nothing Then
+            Return False
+        End If
+        For Each relationship As ResourceRelationship In IndexProperty.Resource.GetRelationsAsSource(GetType(BacnetWirelessInputResource))
+            If DirectCast(relationship.ToResource, BacnetWirelessInputResource).CustomInputName.Value.Equals(portName, StringComparison.InvariantCultureIgnoreCase) Then
+                Return True
+            End If
+        Next
+        Return False
     End Function
 #End Region
 
