@@ -1188,20 +1188,20 @@ Namespace Shapes.Blocks
                     'Deassign resources.
                     Me.DeassignResources()
                 End If
+            End If
 
-                ' Handlers move from the old document to the new one, so a block only hears
-                ' platform changes of the document it is in.
-                If (oldDocument IsNot Nothing) Then
-                    'Unsubscribe from device platform changes.
-                    RemoveHandler oldDocument.AfterDevicePlatformChange, AddressOf Me.OnAfterDevicePlatformChanged
-                    RemoveHandler oldDocument.BeforeDevicePlatformChange, AddressOf Me.OnBeforeDevicePlatformChangeStarts
-                End If
+            ' Handlers move from the old document to the new one, so a block only hears
+            ' platform changes of the document it is in.
+            If (oldDocument IsNot Nothing) Then
+                'Unsubscribe from device platform changes.
+                RemoveHandler oldDocument.AfterDevicePlatformChange, AddressOf Me.OnAfterDevicePlatformChanged
+                RemoveHandler oldDocument.BeforeDevicePlatformChange, AddressOf Me.OnBeforeDevicePlatformChangeStarts
+            End If
 
-                If (newDocument IsNot Nothing) Then
-                    'Subscribe to device platform changes.
-                    AddHandler newDocument.AfterDevicePlatformChange, AddressOf Me.OnAfterDevicePlatformChanged
-                    AddHandler newDocument.BeforeDevicePlatformChange, AddressOf Me.OnBeforeDevicePlatformChangeStarts
-                End If
+            If (newDocument IsNot Nothing AndAlso Not (TypeOf (newDocument) Is ISelfResourceManageable)) Then
+                'Subscribe to device platform changes.
+                AddHandler newDocument.AfterDevicePlatformChange, AddressOf Me.OnAfterDevicePlatformChanged
+                AddHandler newDocument.BeforeDevicePlatformChange, AddressOf Me.OnBeforeDevicePlatformChangeStarts
             End If
         End Sub
 
