@@ -72,7 +72,7 @@ Namespace Shapes.Blocks
                         End If
                     Case EnumLookupMethod.ByMemberIndex
                         ' ByMemberIndex counts from zero: 0 shows FalseText and 1 shows TrueText.
-                        If value >= 0 AndAlso value < s.Count Then
+                        If value >= 0 AndAlso Math.Round(value) < s.Count Then
                             toReturn = s(CInt(value))
                         End If
                     Case EnumLookupMethod.ByMemberValue
@@ -111,7 +111,7 @@ Namespace Shapes.Blocks
         End Sub
 
         Public Overrides Function Clone() As PortFormat
-            Return New BooleanFormat With {.TrueText = Me.m_TrueText, .FalseText = Me.m_FalseText}
+            Return New BooleanFormat With {.TrueText = Me.m_TrueText, .FalseText = Me.m_FalseText, .LookupMethod = Me.m_LookupMethod}
         End Function
 
         Public Overrides Function ToString() As String
