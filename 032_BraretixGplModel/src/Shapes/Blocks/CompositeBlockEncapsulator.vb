@@ -216,6 +216,10 @@ Public Class CompositeBlockEncapsulator
             ElseIf TypeOf obj Is ExportedOutputPort Then
                 ' Exported output ports only have an incoming link to collect.
                 links.Add(DirectCast(obj, ExportedOutputPort).GetIncomingLink)
+            ElseIf TypeOf obj Is ExportedInputPort Then
+                For Each outgoingLink As Link In DirectCast(obj, IOutputPort).GetOutgoingLinks()
+                    links.Add(outgoingLink)
+                Next
             End If
         Next
 
@@ -243,7 +247,9 @@ Public Class CompositeBlockEncapsulator
         ' link from the source document, or from outside into the selection, becomes an exported
         ' input.
         For Each link As Link In m_LinksToModify
-            If link.ToPort.Block Is m_SourceDocument Then
+            If TypeOf link.FromPort Is ExportedPort AndAlso m_ExportedPortsRemap.ContainsKey(DirectCast(link.FromPort, ExportedPort)) Then
+                CreateExportedOutput(New Link(m_ExportedPortsRemap(DirectCast(link.FromPort, ExportedPort)), link.ToPort))
+            ElseIf link.ToPort.Block Is m_SourceDocument Then
                 CreateExportedOutput(link)
             ElseIf link.FromPort.Block Is m_SourceDocument Then
                 CreateExportedInput(link)
