@@ -18,6 +18,7 @@ Namespace Shapes.Blocks
         ''' returns Nothing, each call tries again.
         ''' </summary>
         Private m_Enumeration As CustomEnumerations.Enumeration
+        Private m_EnumerationProject As Project
 
 #End Region
 
@@ -29,6 +30,7 @@ Namespace Shapes.Blocks
         Public Property EnumerationKey() As String
             Set(ByVal value As String)
                 m_EnumerationKey = value
+                m_Enumeration = Nothing
             End Set
             Get
                 Return m_EnumerationKey
@@ -41,6 +43,7 @@ Namespace Shapes.Blocks
         Public Property ManagerKey() As String
             Set(ByVal value As String)
                 m_ManagerKey = value
+                m_Enumeration = Nothing
             End Set
             Get
                 Return m_ManagerKey
@@ -87,8 +90,9 @@ Namespace Shapes.Blocks
             If project Is Nothing Then
                 Return GetFormattedSingle(value, precision, insertPlaceHolder)
             End If
-            If m_Enumeration Is Nothing Then
+            If m_Enumeration Is Nothing OrElse m_EnumerationProject IsNot project Then
                 m_Enumeration = GetEnumeration(project)
+                m_EnumerationProject = project
             End If
             If m_Enumeration Is Nothing Then
                 Return GetFormattedSingle(value, precision, insertPlaceHolder)
@@ -128,6 +132,7 @@ Namespace Shapes.Blocks
         Public Overrides Sub SetSerializedText(ByVal text As String)
             m_ManagerKey = GPL.Model.CustomEnumerations.EnumerationHelper.GetManagerKey(text)
             m_EnumerationKey = GPL.Model.CustomEnumerations.EnumerationHelper.GetEnumerationKey(text)
+            m_Enumeration = Nothing
         End Sub
 
         Public Overrides Function GetExtendedSerializationText(ByVal project As Project) As String
@@ -203,13 +208,13 @@ Namespace Shapes.Blocks
         End Sub
 
         ''' <summary>
-        ''' Only the two keys are copied. The clone gets the constructor's ByMemberValue lookup
-        ''' method and an empty cache.
+        ''' The two keys and the lookup method are copied. The clone gets an empty cache.
         ''' </summary>
         Public Overrides Function Clone() As PortFormat
             Dim result = New EnumFormat With {
                 .EnumerationKey = Me.EnumerationKey,
-                .ManagerKey = Me.ManagerKey
+                .ManagerKey = Me.ManagerKey,
+                .LookupMethod = Me.LookupMethod
             }
             Return result
         End Function
