@@ -187,13 +187,14 @@ Namespace Shapes.Blocks
 #Region " Public methods "
 
         ''' <summary>
-        ''' The new timer builds its own ports. Only the shared shape properties are copied.
+        ''' The new timer builds its own ports. The shared shape properties and the start value are copied.
         ''' </summary>
         Public Overrides Function Clone() As Shape
 
             Dim copy As New InternalTimer()
             MyBase.CopyShapeProperties(copy)
-            'The block has no other specific properties
+            'The start value is the block's own field
+            copy.StartValue = Me.StartValue
 
             Return copy
 
