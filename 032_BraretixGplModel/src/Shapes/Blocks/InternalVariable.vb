@@ -132,7 +132,7 @@ Public Class InternalVariable
             If Me.IndexProperty.Resource IsNot Nothing Then
                 Dim res As InternalVariableResource = CType(Me.IndexProperty.Resource, InternalVariableResource)
                 If res.Persist.Value <> value Then
-                    Dim e As New PropertyChangedEventArgs(Me, "Persist", res.Persist, value)
+                    Dim e As New PropertyChangedEventArgs(Me, "Persist", res.Persist.Value, value)
                     res.Persist.Value = value
                     Me.OnPropertyChanged(e)
                 End If
