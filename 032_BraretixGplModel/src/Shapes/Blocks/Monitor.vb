@@ -149,7 +149,7 @@ Namespace Shapes.Blocks
             If Not m_DisplayText = PortFormat.GetFormattedSingle(value) _
                 OrElse Not m_TextFormat = formattedValue Then
                 ' Built before the fields are overwritten so it carries the previous text.
-                Dim e As PropertyChangedEventArgs = New PropertyChangedEventArgs(Me, "DisplayText", m_DisplayText, formattedValue)
+                Dim e As PropertyChangedEventArgs = New PropertyChangedEventArgs(Me, "DisplayText", m_DisplayText, PortFormat.GetFormattedSingle(value))
                 m_DisplayText = PortFormat.GetFormattedSingle(value)
                 m_TextFormat = formattedValue
                 OnPropertyChanged(e)
