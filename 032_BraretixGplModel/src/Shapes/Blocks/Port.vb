@@ -324,7 +324,7 @@ Namespace Shapes.Blocks
         Public Sub SetName(ByVal name As String)
             ' A Nothing name throws on Trim. No uniqueness check is made, and the event is raised
             ' even when the name is unchanged.
-            Dim pce As New PropertyChangedEventArgs(Me, "Name", m_Name, name)
+            Dim pce As New PropertyChangedEventArgs(Me, "Name", m_Name, name.Trim)
             m_Name = name.Trim
             OnPropertyChanged(pce)
         End Sub
