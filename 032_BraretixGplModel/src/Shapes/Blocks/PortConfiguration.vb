@@ -306,17 +306,17 @@ Namespace Shapes.Blocks
         Public Overrides Sub ChangeMeasurementSystem(ByVal newSystem As MeasurementSystem)
             If AutoSelectSource AndAlso SourceUnit IsNot Nothing Then
                 If newSystem = MeasurementSystem.Metric Then
-                    SourceUnit = SourceUnit.Group.BaseSiUnit
+                    SourceUnit = If(SourceUnit.Group.BaseSiUnit, SourceUnit)
                 Else
-                    SourceUnit = SourceUnit.Group.BaseUsUnit
+                    SourceUnit = If(SourceUnit.Group.BaseUsUnit, SourceUnit)
                 End If
             End If
 
             If AutoSelectTarget AndAlso TargetUnit IsNot Nothing Then
                 If newSystem = MeasurementSystem.Metric Then
-                    TargetUnit = TargetUnit.Group.BaseSiUnit
+                    TargetUnit = If(TargetUnit.Group.BaseSiUnit, TargetUnit)
                 Else
-                    TargetUnit = TargetUnit.Group.BaseUsUnit
+                    TargetUnit = If(TargetUnit.Group.BaseUsUnit, TargetUnit)
                 End If
             End If
         End Sub
