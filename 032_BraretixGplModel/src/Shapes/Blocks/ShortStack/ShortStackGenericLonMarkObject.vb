@@ -150,6 +150,8 @@ Namespace Shapes.Blocks.ShortStack
         If m_CurrentState IsNot Nothing Then
           m_CurrentState.Restore(Me)
         End If
+
+        m_PortsCreatedById = id
       End If
     End Sub
 
