@@ -621,12 +621,12 @@ Namespace Shapes.Blocks.ShortStack
                 Me.CO2Output.Format = New EngineeringUnitsFormat(UnitsManager.GetUnit(EngineeringUnits.PartsPerMillion))
                 Me.CO2OutOfServiceOutput.Format = New BooleanFormat()
                 Me.CO2FaultOutput.Format = New BooleanFormat()
-                Me.CO2ReliabilityOutput.Format = GeneralEnumerationManager.Instance.GetEnumerationFormat("Bacnet.Standard.Reliability")
+                Me.CO2ReliabilityOutput.Format = GeneralEnumerationManager.Instance.GetEnumerationFormat("ShortStack.Standard.Reliability")
 
                 Me.OccupancyOutput.Format = New BooleanFormat()
                 Me.OccupancyOutOfServiceOutput.Format = New BooleanFormat()
                 Me.OccupancyFaultOutput.Format = New BooleanFormat()
-                Me.OccupancyReliabilityOutput.Format = GeneralEnumerationManager.Instance.GetEnumerationFormat("Bacnet.Standard.Reliability")
+                Me.OccupancyReliabilityOutput.Format = GeneralEnumerationManager.Instance.GetEnumerationFormat("ShortStack.Standard.Reliability")
             End If
         End Sub
 
