@@ -287,13 +287,15 @@ Namespace Shapes.Blocks.ShortStack
 			Dim names As New List(Of String)
 
 			If Not objectToEdit.Project Is Nothing Then
-				Dim resource As SmartVueResource = CType(objectToEdit.Project.ResourceManager.CreateNextResource(GetType(SmartVueResource), Nothing), SmartVueResource)
+				Dim resource As SmartVueResource = CType(objectToEdit.Project.ResourceManager.GetResourceInfo(GetType(SmartVueResource), 0, True), SmartVueResource)
 
-				For Each register As SmartVueRegister In resource.SceneManager.GetAllRegisters()
-					If register.IsVisibleToUser AndAlso Not String.IsNullOrEmpty(register.Name.Value) Then
-						names.Add(register.Name.Value)
-					End If
-				Next
+				If Not resource Is Nothing Then
+					For Each register As SmartVueRegister In resource.SceneManager.GetAllRegisters()
+						If register.IsVisibleToUser AndAlso Not String.IsNullOrEmpty(register.Name.Value) Then
+							names.Add(register.Name.Value)
+						End If
+					Next
+				End If
 
 				' The default string comparer is culture-sensitive, so the order can differ
 				' between cultures.
