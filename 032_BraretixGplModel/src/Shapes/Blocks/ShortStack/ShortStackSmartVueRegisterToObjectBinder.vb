@@ -106,7 +106,14 @@ Namespace Shapes.Blocks.ShortStack
             End Get
             Set(ByVal Value As Integer)
                 Me.ObjectIndexProperty.Value = Value
-                m_ObjectIndexConstant.SingleValue = Value
+                If m_NvFieldIndexConstant IsNot Nothing Then
+                    m_ObjectIndexConstant.SingleValue = Value >> 11
+                    If (Value And 2047) <> 2047 Then
+                        m_NvFieldIndexConstant.SingleValue = Value And 2047
+                    End If
+                Else
+                    m_ObjectIndexConstant.SingleValue = Value
+                End If
             End Set
         End Property
 
