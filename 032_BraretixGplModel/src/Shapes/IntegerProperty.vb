@@ -9,6 +9,7 @@ Namespace Shapes
         Inherits ShapeProperty
 
         Private m_DefaultValue As Integer
+        Private m_InitialValue As Integer?
         ''' <summary>
         ''' Defaults to True; only the four-argument constructor changes it.
         ''' </summary>
@@ -16,9 +17,9 @@ Namespace Shapes
 
         Public Overrides ReadOnly Property CanBeSerialized() As Boolean
             Get
-                ' A value equal to the default is not written. After loading, the property keeps
-                ' the value it was constructed with.
-                Return Me.Value <> m_DefaultValue
+                ' A value equal to both the default and the value the property was constructed
+                ' with is not written. After loading, the property keeps the value it was constructed with.
+                Return Me.Value <> m_DefaultValue OrElse (m_InitialValue.HasValue AndAlso CInt(Me.Value) <> m_InitialValue.Value)
             End Get
         End Property
 
@@ -66,15 +67,18 @@ Namespace Shapes
 
         Public Sub New(ByVal name As String, ByVal initialValue As Integer)
             MyBase.New(name, initialValue)
+            m_InitialValue = initialValue
         End Sub
 
         Public Sub New(ByVal name As String, ByVal initialValue As Integer, ByVal defaultValue As Integer)
             MyBase.New(name, initialValue)
+            m_InitialValue = initialValue
             m_DefaultValue = defaultValue
         End Sub
 
         Public Sub New(ByVal name As String, ByVal initialValue As Integer, ByVal defaultValue As Integer, ByVal isPlatformValue As Boolean)
             MyBase.New(name, initialValue)
+            m_InitialValue = initialValue
             m_DefaultValue = defaultValue
             m_IsPlatformValue = isPlatformValue
         End Sub
