@@ -146,7 +146,7 @@ Namespace Shapes
       Set(ByVal Value As String)
         If m_Name <> Value Then
           Dim oldValue As String = m_Name
-          m_Name = Value.Trim()
+          m_Name = If(Value, String.Empty).Trim()
           OnPropertyChanged(New PropertyChangedEventArgs(Me, "Name", oldValue, m_Name))
         End If
       End Set
