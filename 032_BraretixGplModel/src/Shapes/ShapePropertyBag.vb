@@ -67,7 +67,7 @@ Namespace Shapes
             While i.MoveNext()
                 prop = properties(i.Current.Name)
                 If prop IsNot Nothing Then
-                    propValue = m_SerializationData.GetString(prop.Name)
+                    propValue = m_SerializationData.GetString(i.Current.Name)
                     prop.SetSerializedValue(propValue)
                 End If
             End While
