@@ -111,7 +111,9 @@ Public Class TaskManager
             ' Setting True empties the queue, and AddTask ignores new tasks until it is set
             ' False again; setting False restores nothing.
             If value = True Then
-                m_Tasks.FastClear()               ' If current tasks are blocked because device is not accessible become they will work because of lock tracking
+                SyncLock m_Tasks
+                    m_Tasks.FastClear()               ' If current tasks are blocked because device is not accessible become they will work because of lock tracking
+                End SyncLock
             End If
         End Set
     End Property
@@ -172,6 +174,8 @@ Public Class TaskManager
         If m_Platform IsNot Nothing Then
             RemoveHandler m_Platform.DeviceConnectionStateChanged, AddressOf OnDeviceConnectionStateChanged
         End If
+        RemoveHandler m_Project.DevicePlatformChanged, AddressOf OnDevicePlatformChanged
+        [Stop]()
     End Sub
 
     ''' <summary>
@@ -251,8 +255,8 @@ Public Class TaskManager
             ' state has changed.
             '
             m_LockEvent.Set()
-            ' A later Start creates a new event and a new thread.
-            m_LockEvent.Close()
+            ' The task thread closes its event when it exits; a later Start creates a new
+            ' event and a new thread.
         End If
     End Sub
 
@@ -262,15 +266,16 @@ Public Class TaskManager
     Private Sub OnRunTaskThread()
         ' Also loops while Paused, so a paused thread stays blocked in WaitOne and resumes
         ' without being recreated.
-        While m_TaskManagerState = TaskManagerState.Running Or m_TaskManagerState = TaskManagerState.Paused
+        Dim LockEvent As ManualResetEvent = m_LockEvent
+        While Thread.CurrentThread Is m_TaskThread AndAlso (m_TaskManagerState = TaskManagerState.Running Or m_TaskManagerState = TaskManagerState.Paused)
             ' Wait for a lock event to become signaled, which indicates that there
             ' might be a job available for execution.
             '
-            m_LockEvent.WaitOne()
+            LockEvent.WaitOne()
 
             ' Exit the thread if the "Stop" method has been called.
             '
-            If m_TaskManagerState = TaskManagerState.Stopped Then
+            If m_TaskManagerState = TaskManagerState.Stopped OrElse Thread.CurrentThread IsNot m_TaskThread Then
                 Exit While
             End If
 
@@ -296,15 +301,20 @@ Public Class TaskManager
             Else
                 ' If no task is available, reset the lock event and resume
                 ' thread execution.
-                m_LockEvent.Reset()
+                SyncLock m_Tasks
+                    If GetHoldBackState() OrElse GetFirstRunnableTask() Is Nothing Then
+                        LockEvent.Reset()
 
-                ' The all-tasks release ends once nothing runnable is left. Example: with
-                ' three waiting tasks, ProcessAllHeldBackTasks runs all three, then the flag
-                ' is cleared and a fourth task added later is held back again.
-                ResumeHoldBackState(True)
+                        ' The all-tasks release ends once nothing runnable is left. Example: with
+                        ' three waiting tasks, ProcessAllHeldBackTasks runs all three, then the flag
+                        ' is cleared and a fourth task added later is held back again.
+                        ResumeHoldBackState(True)
+                    End If
+                End SyncLock
                 ChangeProcessingState(False)
             End If
         End While
+        LockEvent.Close()
     End Sub
 
     ''' <summary>
@@ -513,11 +523,13 @@ Public Class TaskManager
     Public Sub ProcessAllHeldBackTasks()
         ' Stays set until the task thread finds nothing runnable; set while paused, it takes
         ' effect after the next Start.
-        m_ProcessAllHeldBackTasks = True
+        SyncLock m_Tasks
+            m_ProcessAllHeldBackTasks = True
 
-        If m_TaskManagerState = TaskManagerState.Running Then
-            m_LockEvent.Set()
-        End If
+            If m_TaskManagerState = TaskManagerState.Running Then
+                m_LockEvent.Set()
+            End If
+        End SyncLock
     End Sub
 
     ''' <summary>
@@ -526,11 +538,13 @@ Public Class TaskManager
     Public Sub ProcessNextHeldBackTask()
         ' Releases one task only; cleared after the next task executes, whether or not that
         ' task was held back.
-        m_ProcessOneHeldBackTask = True
+        SyncLock m_Tasks
+            m_ProcessOneHeldBackTask = True
 
-        If m_TaskManagerState = TaskManagerState.Running Then
-            m_LockEvent.Set()
-        End If
+            If m_TaskManagerState = TaskManagerState.Running Then
+                m_LockEvent.Set()
+            End If
+        End SyncLock
     End Sub
 
     ''' <summary>
