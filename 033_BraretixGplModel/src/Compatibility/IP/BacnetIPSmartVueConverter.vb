@@ -149,9 +149,9 @@ Namespace Compatibility.IP
         Private Sub ConvertIPObjectIdentifierToBacnet(binding As Configuration.Bacnet.SmartVueBindingInfo, platform As BacnetPlatform)
             Select Case binding.ObjectIdentifier.ObjectType
                 Case network.Data.Bacnet.ObjectType.AnalogInput, network.Data.Bacnet.ObjectType.AnalogOutput, network.Data.Bacnet.ObjectType.AnalogValue, network.Data.Bacnet.ObjectType.BinaryInput, network.Data.Bacnet.ObjectType.BinaryOutput, network.Data.Bacnet.ObjectType.BinaryValue, network.Data.Bacnet.ObjectType.AnalogValue, network.Data.Bacnet.ObjectType.BinaryValue
-                    ' Shifts back by 100 below instance 3000, so 105 returns to 5 and 1099 to 999.
-                    ' An IP instance of 2000 also becomes 1900.
-                    If binding.ObjectIdentifier.InstanceId < 3000 Then
+                    ' Shifts back by 100 from instance 100 up to 1099, so 105 returns to 5 and 1099
+                    ' to 999. An IP instance of 2000 stays 2000.
+                    If binding.ObjectIdentifier.InstanceId >= 100 AndAlso binding.ObjectIdentifier.InstanceId < 1100 Then
                         binding.NumericObjectIdentifier.Value = New ObjectIdentifier(binding.ObjectIdentifier.ObjectType, binding.ObjectIdentifier.InstanceId - 100).ToUInt32()
                         binding.NumericObjectIdentifier.Save()
                     End If
