@@ -61,7 +61,7 @@ Namespace Compatibility.IP
                 ' **********************************************************************
 
                 fromResourceCommand.ObjectName.CopyTo(toResource.ActuatorSetpoint.ObjectName)
-                ' The unit goes only from IP to BACnet, and the BACnet-to-IP path copies no unit.
+                ' The unit is copied in both directions.
                 fromResourceCommand.ObjectUnit.CopyTo(toResource.ActuatorSetpoint.ObjectUnit)
                 fromResourceCommand.CovPeriod.CopyTo(toResource.ActuatorSetpoint.CovPeriod)
                 fromResourceCommand.CovMinSendTime.CopyTo(toResource.ActuatorSetpoint.CovMinSendTime)
@@ -137,6 +137,7 @@ Namespace Compatibility.IP
                 ' **********************************************************************
 
                 fromResource.ActuatorSetpoint.ObjectName.CopyTo(toResource.ObjectName)
+                fromResource.ActuatorSetpoint.ObjectUnit.CopyTo(toResource.ObjectUnit)
                 ' The command name comes from ActuatorSetpoint and the position name from
                 ' ActuatorPosition, and DefaultValue goes only to the command resource.
                 fromResource.ActuatorSetpoint.CovPeriod.CopyTo(toResource.CovPeriod)
@@ -152,6 +153,7 @@ Namespace Compatibility.IP
                 ' **********************************************************************
 
                 fromResource.ActuatorPosition.ObjectName.CopyTo(toResource.ObjectName)
+                fromResource.ActuatorPosition.ObjectUnit.CopyTo(toResource.ObjectUnit)
                 fromResource.ActuatorPosition.CovPeriod.CopyTo(toResource.CovPeriod)
                 fromResource.ActuatorPosition.CovMinSendTime.CopyTo(toResource.CovMinSendTime)
                 fromResource.ActuatorPosition.CovIncrement.CopyTo(toResource.CovIncrement)
