@@ -320,9 +320,13 @@ Public Class IPLcdConverter
 				toResource.Languages.Value.Add(New LcdScreenLanguageInfo(languageString, False))
 			End If
 		End If
-		Dim defaultLanguage As LcdScreenLanguageFileInfo = LcdScreenLanguageHelper.GetLcdScreenLanguageFileInfo(fromConfigHolder.GetOptionalLanguageFileDisplayName())
+		Dim defaultLanguage As LcdScreenLanguageFileInfo = If(fromConfigHolder.DefaultLanguageId = 2, LcdScreenLanguageHelper.GetLcdScreenLanguageFileInfo(fromConfigHolder.GetOptionalLanguageFileDisplayName()), Nothing)
 		If defaultLanguage IsNot Nothing Then
 			toResource.DefaultLanguage.Value = defaultLanguage.DisplayName
+		ElseIf fromConfigHolder.DefaultLanguageId = 0 AndAlso fromConfigHolder.UseBuiltInEnglish Then
+			toResource.DefaultLanguage.Value = "English"
+		ElseIf fromConfigHolder.DefaultLanguageId = 1 AndAlso fromConfigHolder.UseBuiltInFrench Then
+			toResource.DefaultLanguage.Value = "Français"
 		ElseIf toResource.Languages.Value.Count > 0 Then
 			toResource.DefaultLanguage.Value = toResource.Languages.Value(0).DisplayName.Value
 		End If
