@@ -124,9 +124,9 @@ Namespace Compilation.IP
          If lPoint Is Nothing Then
             lPointName = lPointName.Trim
 
-            ' The trimmed port name is compared exactly with the configured names, so two points
+            ' The trimmed port name is compared with the trimmed configured names, so two points
             ' with the same name report an ambiguity error and emit nothing.
-            Dim candidates As List(Of Configuration.IP.IPModbusPoint) = (From p In lDeviceResource.Points.Value Where p.Name.Value = lPointName).ToList()
+            Dim candidates As List(Of Configuration.IP.IPModbusPoint) = (From p In lDeviceResource.Points.Value Where p.Name.Value.Trim = lPointName).ToList()
             If candidates.Count = 0 Then
                m_Compiler.Output.AddError(node.Block, Nothing, port, node.Block.Document, "No point named '" & lPointName & "' can be found.", ErrorSeverity.Error)
 
