@@ -80,10 +80,14 @@ Namespace Compilation.IP
           Case port Is block.TriggerTranslationTrendLogInput
             ' Trend-log triggering is delegated to the shared helper, given the trend-log resource
             ' of the matching object.
-            GenerateTriggerTrendLogInstructions(compiler, node, port, DirectCast(block.IndexProperty.Resource, BacnetIPSunblindOutputResource).GetOutputObjectResource(BacnetIPSunblindOutputObjectType.Translation, True).GetTrendLogResource())
+            If block.IndexProperty.Resource IsNot Nothing Then
+              GenerateTriggerTrendLogInstructions(compiler, node, port, DirectCast(block.IndexProperty.Resource, BacnetIPSunblindOutputResource).GetOutputObjectResource(BacnetIPSunblindOutputObjectType.Translation, True).GetTrendLogResource())
+            End If
 
           Case port Is block.TriggerRotationTrendLogInput
-            GenerateTriggerTrendLogInstructions(compiler, node, port, DirectCast(block.IndexProperty.Resource, BacnetIPSunblindOutputResource).GetOutputObjectResource(BacnetIPSunblindOutputObjectType.Rotation, True).GetTrendLogResource())
+            If block.IndexProperty.Resource IsNot Nothing Then
+              GenerateTriggerTrendLogInstructions(compiler, node, port, DirectCast(block.IndexProperty.Resource, BacnetIPSunblindOutputResource).GetOutputObjectResource(BacnetIPSunblindOutputObjectType.Rotation, True).GetTrendLogResource())
+            End If
 
           Case port Is block.TriggerTranslationBroadcastInput
             m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushData, "Push " & CStr(indexBroadcastTranslation) & " to specify the index of the element to write.", New IPDataParameter(indexBroadcastTranslation)))
