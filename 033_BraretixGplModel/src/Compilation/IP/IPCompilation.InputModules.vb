@@ -55,7 +55,7 @@ Namespace Compilation.IP
                     Case port Is lightInputBlock.TriggerTrendLogInput
                         Dim objectResource As BacnetIPObjectResource = lightInputBlock.IndexProperty.Resource
 
-                        GenerateTriggerTrendLogInstructions(compiler, node, port, objectResource.GetTrendLogResource())
+                        If objectResource IsNot Nothing Then GenerateTriggerTrendLogInstructions(compiler, node, port, objectResource.GetTrendLogResource())
                     ' Each device access below uses one pattern: push the element index, then the
                     ' device instruction that names the memory element. The index must be the last
                     ' value pushed before that instruction, so nothing may be emitted between the
@@ -271,7 +271,7 @@ Namespace Compilation.IP
 
                         Dim objectResource As BacnetIPObjectResource = lightOutputBlock.IndexProperty.Resource
 
-                        GenerateTriggerTrendLogInstructions(compiler, node, port, objectResource.GetTrendLogResource())
+                        If objectResource IsNot Nothing Then GenerateTriggerTrendLogInstructions(compiler, node, port, objectResource.GetTrendLogResource())
                     Case port Is lightOutputBlock.TriggerBroadcastInput
                         ' Specifies the index of the variable
                         m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushData,
