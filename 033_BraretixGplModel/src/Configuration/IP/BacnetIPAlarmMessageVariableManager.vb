@@ -43,8 +43,10 @@ Public Class BacnetIPAlarmMessageVariableManager
         Using s As Stream = File.OpenRead(filename)
             Dim content() As Byte = New Byte(CInt(s.Length - 1)) {}
             s.Read(content, 0, content.Length)
-            ' The content is decoded as ASCII, so any byte above 127 becomes "?".
-            xml = Text.Encoding.ASCII.GetString(content)
+            ' The content is decoded as UTF-8 unless a byte-order mark names another encoding; the mark itself is skipped.
+            Using r As New StreamReader(New MemoryStream(content), Text.Encoding.UTF8, True)
+                xml = r.ReadToEnd()
+            End Using
         End Using
 
         ReadDefinitionFromXmlString(xml)
