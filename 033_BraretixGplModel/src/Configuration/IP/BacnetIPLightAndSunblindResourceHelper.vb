@@ -83,16 +83,18 @@ Namespace Configuration.IP
 
       Const setFreezeUnitsPropertyName = "FreezeUnits"
 
-      ' Units can only be changed while FreezeUnits is False, and it is set back to True once both
-      ' are set.
+      ' Units can only be changed while FreezeUnits is False, and it is set back to True
+      ' afterwards.
       Dim freezeUnitsProperty = prop.GetType.GetProperty(setFreezeUnitsPropertyName, BindingFlags.Instance Or BindingFlags.Public)
       freezeUnitsProperty.SetValue(prop, False)
 
-      ' Enum.Parse throws on an unknown unit id, and ConfigureProperties logs that error.
-      prop.GetType.GetMethod("SetBaseUnits", BindingFlags.Instance Or BindingFlags.Public).Invoke(prop, {UnitsManager.GetUnit([Enum].Parse(GetType(EngineeringUnits), info.BaseUnitId))})
-      prop.GetType.GetProperty("Units", BindingFlags.Instance Or BindingFlags.Public).SetValue(prop, UnitsManager.GetUnit([Enum].Parse(GetType(EngineeringUnits), info.UnitId)))
-
-      freezeUnitsProperty.SetValue(prop, True)
+      Try
+        ' Enum.Parse throws on an unknown unit id, and ConfigureProperties logs that error.
+        prop.GetType.GetMethod("SetBaseUnits", BindingFlags.Instance Or BindingFlags.Public).Invoke(prop, {UnitsManager.GetUnit([Enum].Parse(GetType(EngineeringUnits), info.BaseUnitId))})
+        prop.GetType.GetProperty("Units", BindingFlags.Instance Or BindingFlags.Public).SetValue(prop, UnitsManager.GetUnit([Enum].Parse(GetType(EngineeringUnits), info.UnitId)))
+      Finally
+        freezeUnitsProperty.SetValue(prop, True)
+      End Try
     End Sub
 
     Private Shared Sub ConfigurePropertyDefaultValue(resource As IPResource, prop As ObjectProperty, info As LightAndSunblindPropertyInfo)
