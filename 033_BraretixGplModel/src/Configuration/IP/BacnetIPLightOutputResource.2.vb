@@ -270,9 +270,9 @@ Namespace Configuration.IP
                 End If
             Else
                 'Check type
-                If Not TypeOf Me.AlarmProperty.Value Is BacnetIPAlarm Then
-                    ' For OnOff only a missing alarm is replaced. An existing BacnetIPAlarm of any
-                    ' subtype is kept, since the property can only hold BacnetIPAlarm values.
+                If Me.AlarmProperty.Value Is Nothing OrElse TypeOf Me.AlarmProperty.Value Is BacnetIPAnalogAlarm Then
+                    ' For OnOff a missing or analog alarm is replaced by a plain alarm. Any other
+                    ' existing BacnetIPAlarm is kept.
                     Me.AlarmProperty.Value = New BacnetIPAlarm
                 End If
             End If
