@@ -52,7 +52,7 @@ Namespace Configuration.IP
 			' as 1 and any other text reads as 0. Units, COV increment and fade time are left
 			' untouched.
 			If Me.ObjectToRead.OutputType.Value = LightAndSunblindOutputType.Light230V AndAlso prop Is Me.ObjectToRead.DefaultAction Then
-				Me.ObjectToRead.DefaultAction.Value = CSng(String.Equals(node.InnerText, "Active", StringComparison.InvariantCultureIgnoreCase))
+				Me.ObjectToRead.DefaultAction.Value = If(String.Equals(node.InnerText, "Active", StringComparison.InvariantCultureIgnoreCase), 1.0F, 0.0F)
 			ElseIf Me.ObjectToRead.OutputType.Value = LightAndSunblindOutputType.Light230V AndAlso (prop Is Me.ObjectToRead.ObjectUnit OrElse prop Is Me.ObjectToRead.CovIncrement OrElse prop Is Me.ObjectToRead.FadeTime) Then
 				'Don't apply units. Do nothing
 			ElseIf Me.ObjectToRead.LightOutputInfo IsNot Nothing AndAlso TypeOf prop Is IPropertyWithUnits Then
