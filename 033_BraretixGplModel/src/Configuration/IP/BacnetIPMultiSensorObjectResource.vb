@@ -288,6 +288,11 @@ Namespace Configuration.IP
         Select Case True
           ' InputType changed
           Case e.RootEvent.Property Is InputType
+            ' Every type except motion uses an analog alarm. It is put back before the unit changes,
+            ' because the unit change updates the analog alarm limits.
+            If InputType.Value <> IPMultiSensorInputType.SensorMotion AndAlso Not TypeOf AlarmProperty.Value Is BacnetIPAnalogAlarm Then
+              AlarmProperty.Value = New BacnetIPAnalogAlarm()
+            End If
             Select Case InputType.Value
               Case IPMultiSensorInputType.SensorTemperature, IPMultiSensorInputType.RemoteTemperature
                 ' With no project the measurement system is unknown, so the temperature unit is
