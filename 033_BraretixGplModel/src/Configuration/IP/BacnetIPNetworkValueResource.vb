@@ -1446,7 +1446,7 @@ Public Class BacnetIPNetworkValueResource
             Return
         End If
 
-        localObject.ConfigureDevice(DevicePlatform)
+        localObject.ConfigureDevice(targetPlatform)
     End Sub
 
     Private ReadOnly Property IsRemote As Boolean Implements Configuration.Bacnet.IBacnetObjectInfoProvider.IsRemote
