@@ -88,8 +88,8 @@ Namespace Configuration.IP
       Dim resourceIsNew = Project.ResourceManager.GetResourceInfo(GetType(BacnetIPNetworkValueResource), preferredIndex) Is Nothing
 
       ' Counted before the new value is created, so a device that already holds 999 objects
-      ' rejects the insert.
-      If networkValueToInsert.IsOwnedByRemoteDevice AndAlso remoteDeviceResource.GetRemoteObjects().Count >= 999 Then
+      ' rejects the insert of a new value.
+      If resourceIsNew AndAlso networkValueToInsert.IsOwnedByRemoteDevice AndAlso remoteDeviceResource.GetRemoteObjects().Count >= 999 Then
         Throw New Exception(String.Format("Device {0} can't have more remote objects!", remoteDeviceResource.Name))
       End If
 
