@@ -476,9 +476,13 @@ Namespace Configuration.IP
             Dim fileFolderComp = DirectCast(DirectCast(DevicePlatform, IPPlatform).DeviceTemplate.GetComponent("BacnetTrendLog"), DeviceFileComponent)
             Dim parameters As New Dictionary(Of DeviceFileComponentFormatParameter, String)
             ' The folder name uses the trend log's own Index + 1, not this object's instance, so
-            ' an associated trend log must exist before this runs. For example, trend log Index 6
+            ' without an associated trend log there is no history. For example, trend log Index 6
             ' gives the ObjectInstance parameter "7".
-            parameters.Add(DeviceFileComponentFormatParameter.ObjectInstance, CStr(GetTrendLogResource().Index + 1))
+            Dim trendLog = GetTrendLogResource()
+            If trendLog Is Nothing Then
+                Return New Byte() {}
+            End If
+            parameters.Add(DeviceFileComponentFormatParameter.ObjectInstance, CStr(trendLog.Index + 1))
             'Get the path for the file folder
             Dim folderPath = DeviceFileComponent.FormatParameters(fileFolderComp.FilePath, parameters)
             'Remove the xml at the end of the path
