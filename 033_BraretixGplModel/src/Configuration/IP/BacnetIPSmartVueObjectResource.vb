@@ -329,8 +329,8 @@ Namespace Configuration.IP
                 ' For consistence sake, set the units according to
                 ' the project unit system.
                 If Me.InputType.Value = SmartVueInputType.SpaceTemp OrElse Me.InputType.Value = SmartVueInputType.CO2 Then
-                    ' Metric gives Celsius; any other system gives Fahrenheit.
-                    Dim defaultUnit As EngineeringUnits = If(Me.Project.MeasurementSystem = MeasurementSystem.Metric, EngineeringUnits.DegreesCelsius, EngineeringUnits.DegreesFahrenheit)
+                    ' CO2 gives parts per million. For temperature, Metric gives Celsius; any other system gives Fahrenheit.
+                    Dim defaultUnit As EngineeringUnits = If(Me.InputType.Value = SmartVueInputType.CO2, EngineeringUnits.PartsPerMillion, If(Me.Project.MeasurementSystem = MeasurementSystem.Metric, EngineeringUnits.DegreesCelsius, EngineeringUnits.DegreesFahrenheit))
                     Me.ObjectUnit.Value = defaultUnit
                     Me.ObjectUnit.Save()
                 End If
@@ -420,6 +420,10 @@ Namespace Configuration.IP
             ' Select Case True runs only the first case whose property matches the changed one.
             Select Case True
                 Case e.RootEvent.Property Is InputType
+                    ' Analog input types need an analog alarm before their unit is set.
+                    If InputType.Value <> SmartVueInputType.Motion AndAlso TypeOf AlarmProperty.Value Is BacnetIPBInaryAlarm Then
+                        AlarmProperty.Value = New BacnetIPAnalogAlarm()
+                    End If
                     ' Synchronize the AI/AV Unit/Range according to the measurement system.
                     Select Case InputType.Value
                         Case SmartVueInputType.SpaceTemp
