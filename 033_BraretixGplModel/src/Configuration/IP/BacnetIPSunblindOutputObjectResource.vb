@@ -445,9 +445,11 @@ Namespace Configuration.IP
         Private Sub UpdateAlarmUnitAndRange()
             ' This expects the alarm value to be the BacnetIPAnalogAlarm created in
             ' InitializeProperties. If another alarm type is assigned, the DirectCast fails.
-            DirectCast(Me.AlarmProperty.Value, BacnetIPAnalogAlarm).HighLimit.SetBaseUnits(Me.GetObjectUnit)
-            DirectCast(Me.AlarmProperty.Value, BacnetIPAnalogAlarm).LowLimit.SetBaseUnits(Me.GetObjectUnit)
-            DirectCast(Me.AlarmProperty.Value, BacnetIPAnalogAlarm).DeadBand.SetBaseUnits(Me.GetObjectUnit)
+            Dim analogAlarm As BacnetIPAnalogAlarm = DirectCast(Me.AlarmProperty.Value, BacnetIPAnalogAlarm)
+            If analogAlarm Is Nothing Then Return
+            analogAlarm.HighLimit.SetBaseUnits(Me.GetObjectUnit)
+            analogAlarm.LowLimit.SetBaseUnits(Me.GetObjectUnit)
+            analogAlarm.DeadBand.SetBaseUnits(Me.GetObjectUnit)
         End Sub
 
 #End Region
