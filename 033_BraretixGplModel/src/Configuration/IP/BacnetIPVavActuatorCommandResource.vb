@@ -322,6 +322,7 @@ Namespace Configuration.IP
                     Else
                         CovIncrement.SetBaseUnits(UnitsManager.GetUnit(ObjectUnit.Value))
                     End If
+                    InitializeResourceFormat()
             End Select
         End Sub
 
