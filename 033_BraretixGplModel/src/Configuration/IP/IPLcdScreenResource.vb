@@ -250,6 +250,7 @@ Public Class IPLcdScreenResource
                 SerializationTools.TryGetElementInSerializationInfo(info, "AboutImage", rawImage)
                 If rawImage IsNot Nothing AndAlso rawImage.Length > 0 Then
                     stream.Write(rawImage, 0, rawImage.Length)
+                    stream.Position = 0
                     Try
                         AboutImage.Value = CType(Bitmap.FromStream(stream), Bitmap)
                         BackupAboutImage()
@@ -365,8 +366,11 @@ Public Class IPLcdScreenResource
         Dim useUpdateFile As Boolean = False
         Dim filePath As String = Path.Combine(Path.GetDirectoryName(GetResourceDeviceFilePath(DirectCast(DevicePlatform, IPPlatform), Me, useUpdateFile)), AboutImageName).Replace("\", "/")
         Dim stream As New MemoryStream
-        Dim clonedImage As New Bitmap(GetAboutImagePreview())
-        clonedImage.Save(stream, System.Drawing.Imaging.ImageFormat.Png)
+        Using previewImage As Bitmap = GetAboutImagePreview()
+            Using clonedImage As New Bitmap(previewImage)
+                clonedImage.Save(stream, System.Drawing.Imaging.ImageFormat.Png)
+            End Using
+        End Using
         Return New DeviceFileEntry(filePath, stream, False, Me)
     End Function
 
@@ -425,6 +429,7 @@ Public Class IPLcdScreenResource
         AddHandler usersCollection.Removed, AddressOf OnUserRemoved
         For Each user As LcdScreenUserInfo In usersCollection
             user.UsernameFilterDelegate = AddressOf OnFilterUsername
+            user.PasswordValidatorDelegate = AddressOf OnValidatePassword
         Next
     End Sub
 
@@ -433,6 +438,7 @@ Public Class IPLcdScreenResource
         RemoveHandler usersCollection.Removed, AddressOf OnUserRemoved
         For Each user As LcdScreenUserInfo In usersCollection
             user.UsernameFilterDelegate = Nothing
+            user.PasswordValidatorDelegate = Nothing
         Next
     End Sub
 
