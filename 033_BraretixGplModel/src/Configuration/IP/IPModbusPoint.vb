@@ -489,9 +489,11 @@ Namespace Configuration.IP
     Private Sub UpdateDataType()
       Select Case Me.RegisterType.Value
         Case ModbusRegisterType.Coil, ModbusRegisterType.DiscreteInput
-          ' Coil and DiscreteInput offer only Bit. For register types the current DataType is left
-          ' as it is.
+          ' Coil and DiscreteInput offer only Bit. For register types the current DataType is kept
+          ' unless it is Bit, which register types do not offer.
           Me.DataType.Value = ModbusPointDataType.Bit
+        Case Else
+          If Me.DataType.Value = ModbusPointDataType.Bit Then Me.DataType.Value = ModbusPointDataType.Float
       End Select
       ' Raised even when the value did not change, because the lists from OnGetDataTypeList and
       ' OnGetAccessTypeList depend on RegisterType.
