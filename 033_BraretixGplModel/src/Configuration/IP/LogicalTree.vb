@@ -97,8 +97,10 @@ Namespace Configuration.IP
 
 		Public Sub ReadJson(ByVal stream As Stream)
 
-			Dim jsonSeserializer As JsonSeserializer = New JsonSeserializer()
-			jsonSeserializer.Deserialize(Of LogicalTree)(stream)
+			' Read as the serializer reads a stream, leaving it open, and loaded as FromJson loads.
+			Using reader As New StreamReader(stream, System.Text.Encoding.UTF8, True, 1024, True)
+				Me.FromJson(reader.ReadToEnd())
+			End Using
 
 		End Sub
 
