@@ -83,6 +83,7 @@ Namespace Configuration.IP
             Dim objType As ObjectType = Me.m_ExtraJsonData("objType").ToObject(Of ObjectType)()
             Dim instanceId As Int32 = Me.m_ExtraJsonData("objInstance").ToObject(Of Int32)()
             Me.ObjectIdentifier.Value = New ObjectIdentifier(objType, instanceId)
+            Me.Name.Value = Me.m_ExtraJsonData("name").ToObject(Of String)()
         End Sub
 
         #End Region
