@@ -616,7 +616,7 @@ Public Class LogicalTreeResource
             If taggableResource.TagsProperty.Value IsNot Nothing Then
                 For Each tag As LogicalTreeTag In taggableResource.TagsProperty.Value.OfType(Of LogicalTreeTag)()
                     Dim tagPath = SplitFolderPath(CType(tag.Data.Value, String))
-                    If FormatFolderPath(tagPath).StartsWith(strOldPath) Then
+                    If tagPath.Count >= oldPath.Count AndAlso [String].Equals(FormatFolderPath(tagPath.GetRange(0, oldPath.Count)), strOldPath, StringComparison.InvariantCulture) Then
                         Dim replace = New List(Of String)(newPath)
                         If tagPath.Count > oldPath.Count Then
                             replace.AddRange(tagPath.GetRange(oldPath.Count, tagPath.Count - oldPath.Count))
