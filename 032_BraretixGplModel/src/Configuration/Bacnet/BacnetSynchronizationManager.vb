@@ -368,8 +368,8 @@ Namespace Configuration.Bacnet
                 ElseIf includeIntoChunk AndAlso entry.Name = "CompiledCode" Then
                     ' Make sure compiled code is only compiled and compiled one time
                     m_Log.Trace("Building the compiled code entry...", entry.Name)
-                    ' Compiled code is appended to the chunk already open, with no file check and
-                    ' no new chunk, so its bytes land right after the preceding entry's bytes.
+                    ' Compiled code is appended to the chunk already open in its file; otherwise it
+                    ' starts a new chunk at its own offset.
                     WriteCompiledCode(entry)
                     m_Log.Trace("Code entry built successfully.", entry.Name)
                 ElseIf includeIntoChunk Then
@@ -408,14 +408,14 @@ Namespace Configuration.Bacnet
             End If
 
             Dim bytes As Byte() = compiler.Output.ByteCode
-            m_CurrentDataChunk.Write(bytes)
+            WriteDataToChunk(bytes, entry, 0, m_CurrentDataChunk IsNot Nothing AndAlso m_CurrentDataChunk.FileId <> entry.FileId)
 
             ' Rest of section must be empty
             Dim emptyBytes = New Byte(entry.TotalLength - bytes.Length - 1) {}
             For i As Integer = 0 To emptyBytes.Length - 1
                 emptyBytes(i) = CByte(255)
             Next
-            m_CurrentDataChunk.Write(emptyBytes)
+            WriteDataToChunk(emptyBytes, entry, 0, False)
         End Sub
 
         Private Sub OnDownloadDataChunksToDevice(manager As SynchronizationManager, syncTask As SynchronizationTaskInfo)
