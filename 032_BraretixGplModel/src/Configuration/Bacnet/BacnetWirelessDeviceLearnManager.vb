@@ -20,8 +20,8 @@ Namespace Configuration.Bacnet
         Private m_DeviceId As String = "00000000"
         Private m_EquipmentProfile As Integer = 0
         ''' <summary>
-        ''' -255 means no strength is known. ESP2 parsing never writes this field, so it keeps its
-        ''' last value.
+        ''' -255 means no strength is known. ESP2 telegrams carry none, so ESP2 parsing resets it to
+        ''' -255.
         ''' </summary>
         Private m_RSSI As Int16 = -255
 
@@ -173,6 +173,8 @@ Namespace Configuration.Bacnet
         End Sub
 
         Private Sub ParseESP2LearnedData()
+            ' ESP2 telegrams carry no RSSI
+            m_RSSI = -255
 
             ' Every ESP2 parser reads the sender ID from bytes 5-8, so at least 9 bytes are
             ' needed.
