@@ -114,8 +114,8 @@ Public Class BacnetWirelessSensorPropertyInfo
         m_UnitId = Integer.Parse(Xml.XmlTools.GetAttributeValue("unitId", node, Network.Data.Units.EngineeringUnits.noUnits))
         ' Without minValue or maxValue, the range is the full Double range. The round-trip r
         ' format lets these extreme defaults parse back without overflow.
-        m_MinimumValue = Double.Parse(Xml.XmlTools.GetAttributeValue("minValue", node, Double.MinValue.ToString("r")))
-        m_MaximumValue = Double.Parse(Xml.XmlTools.GetAttributeValue("maxValue", node, Double.MaxValue.ToString("r")))
+        m_MinimumValue = Double.Parse(Xml.XmlTools.GetAttributeValue("minValue", node, Double.MinValue.ToString("r", System.Globalization.CultureInfo.InvariantCulture)), System.Globalization.CultureInfo.InvariantCulture)
+        m_MaximumValue = Double.Parse(Xml.XmlTools.GetAttributeValue("maxValue", node, Double.MaxValue.ToString("r", System.Globalization.CultureInfo.InvariantCulture)), System.Globalization.CultureInfo.InvariantCulture)
         m_RepeatNode = Xml.XmlTools.GetAttributeValue("repeat", node, String.Empty)
         ' Stays Nothing when the value attribute is absent, meaning there is no default to apply.
         m_DefaultValue = Xml.XmlTools.GetAttributeValue("value", node, Nothing)
@@ -139,7 +139,7 @@ Public Class BacnetWirelessSensorPropertyInfo
         For Each value As String In values
             Dim keyValuePair As String() = value.Split("="c)
             Dim enumValue As Double
-            If keyValuePair.Length = 2 AndAlso Double.TryParse(keyValuePair(0), enumValue) Then
+            If keyValuePair.Length = 2 AndAlso Double.TryParse(keyValuePair(0), System.Globalization.NumberStyles.Float Or System.Globalization.NumberStyles.AllowThousands, System.Globalization.CultureInfo.InvariantCulture, enumValue) Then
                 EnumerationValues.Add(enumValue, keyValuePair(1))
             End If
         Next
