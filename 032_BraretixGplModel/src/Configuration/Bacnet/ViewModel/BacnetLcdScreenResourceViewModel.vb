@@ -520,6 +520,8 @@ Namespace Configuration.Bacnet.ViewModel
 			e.Element.UsernameFilterDelegate = AddressOf Me.OnFilterUsername
 			e.Element.PasswordValidatorDelegate = AddressOf Me.OnValidatePassword
 			AddHandler e.Element.PropertyChanged, AddressOf Me.OnUserPropertyChanged
+			Me.LcdScreenCustomResource.ConfigHolder.UsePasswords = True
+			Me.RefreshAccessRightFromModelResource(e.Element.AccessRight.Value, e.Element.Password.Value)
 		End Sub
 
 		Private Sub OnUserRemoved(ByVal sender As Object, ByVal e As PowerListEventArgs(Of CommonLcdScreenUserInfo))
