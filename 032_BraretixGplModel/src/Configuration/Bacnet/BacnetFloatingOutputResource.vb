@@ -88,21 +88,13 @@ Namespace Configuration.Bacnet
 			Get
 				If m_TemporaryCloseOutput Is Nothing Then
 					m_TemporaryCloseOutput = New BacnetHardwareOutputResource(-1)
-					' With no related outputs the copy gets defaults. For example, Index 0 gives
-					' the name "Close Output 1".
-					If Me.GetRelationsAsSource(GetType(BacnetHardwareOutputResource)).Count = 0 Then
+					' With no related output matching CloseOutput the copy gets defaults. For
+					' example, Index 0 gives the name "Close Output 1".
+					Dim existingOutput As BacnetHardwareOutputResource = GetHardwareOutputResource(CInt(Me.CloseOutput.Value))
+					If existingOutput Is Nothing Then
 						m_TemporaryCloseOutput.ObjectName.Value = "Close Output " & (Me.Index + 1)
 						m_TemporaryCloseOutput.Maximum.Value = 10 'Se lo puede configurar con 1 y el output reacciona igual. Agarramos de default el valor mas usado
 					Else
-						Dim existingOutput As BacnetHardwareOutputResource
-						' This relies on the two related outputs. The first is used when its index
-						' matches CloseOutput, otherwise the second, so there must be a second
-						' relation whenever the first does not match.
-						If Me.CloseOutput.Value = Me.GetRelationsAsSource(GetType(BacnetHardwareOutputResource))(0).ToResource.Index Then
-							existingOutput = DirectCast(Me.GetRelationsAsSource(GetType(BacnetHardwareOutputResource))(0).ToResource, BacnetHardwareOutputResource)
-						Else
-							existingOutput = DirectCast(Me.GetRelationsAsSource(GetType(BacnetHardwareOutputResource))(1).ToResource, BacnetHardwareOutputResource)
-						End If
 						m_TemporaryCloseOutput.CopyFrom(existingOutput)
 						m_TemporaryCloseOutput.Name = existingOutput.Name
 						m_TemporaryCloseOutput.ObjectName.Value = existingOutput.Name
@@ -120,18 +112,11 @@ Namespace Configuration.Bacnet
 			Get
 				If m_TemporaryOpenOutput Is Nothing Then
 					m_TemporaryOpenOutput = New BacnetHardwareOutputResource(-1)
-					If Me.GetRelationsAsSource(GetType(BacnetHardwareOutputResource)).Count = 0 Then
+					Dim existingOutput As BacnetHardwareOutputResource = GetHardwareOutputResource(CInt(Me.OpenOutput.Value))
+					If existingOutput Is Nothing Then
 						m_TemporaryOpenOutput.ObjectName.Value = "Open Output " & (Me.Index + 1)
 						m_TemporaryOpenOutput.Maximum.Value = 10 'Se lo puede configurar con 1 y el output reacciona igual. Agarramos de default el valor mas usado
 					Else
-						Dim existingOutput As BacnetHardwareOutputResource
-						' This uses the first related output if its index matches OpenOutput,
-						' otherwise the second.
-						If Me.OpenOutput.Value = Me.GetRelationsAsSource(GetType(BacnetHardwareOutputResource))(0).ToResource.Index Then
-							existingOutput = DirectCast(Me.GetRelationsAsSource(GetType(BacnetHardwareOutputResource))(0).ToResource, BacnetHardwareOutputResource)
-						Else
-							existingOutput = DirectCast(Me.GetRelationsAsSource(GetType(BacnetHardwareOutputResource))(1).ToResource, BacnetHardwareOutputResource)
-						End If
 						m_TemporaryOpenOutput.CopyFrom(existingOutput)
 						m_TemporaryOpenOutput.Name = existingOutput.Name
 						m_TemporaryOpenOutput.ObjectName.Value = existingOutput.Name
@@ -270,6 +255,9 @@ Namespace Configuration.Bacnet
 				bacnetFloatingOutput.DriveTime.Value = DriveTime.Value
 				bacnetFloatingOutput.ResyncDeadBand.Value = ResyncDeadBand.Value
 				bacnetFloatingOutput.Direction.Value = Direction.Value
+				bacnetFloatingOutput.Options.Bits(0).Value = Options.Bits(0).Value
+				bacnetFloatingOutput.Options.Bits(1).Value = Options.Bits(1).Value
+				bacnetFloatingOutput.OutputSource.Value = OutputSource.Value
 
 				'Copy hidden resource configuration
 				bacnetFloatingOutput.TemporaryCloseOutput.Minimum.Value = Me.TemporaryCloseOutput.Minimum.Value
