@@ -149,9 +149,12 @@ Namespace Configuration.ShortStack
         If (Not Object.Equals(value, m_format)) Then
           Dim e As New PropertyChangedEventArgs(Me, "Format", m_format, value)
           m_format = value.Clone()
-          ' The new format is pushed to the device variable at once, and the resource format is
+          ' The new format is pushed to the device variable, if any, and the resource format is
           ' rebuilt with AutoSelect off so the chosen format is kept.
-          DirectCast(GetNetworkVariables()(0), ILonDataObject).ChangeFormat(m_format.Clone(), True)
+          Dim nvs As INetworkVariable() = GetNetworkVariables()
+          If nvs IsNot Nothing Then
+            DirectCast(nvs(0), ILonDataObject).ChangeFormat(m_format.Clone(), True)
+          End If
 
           Me.ResourceFormat = New DrfFormat(value.Clone())
           CType(Me.ResourceFormat, DrfFormat).AutoSelect = False
