@@ -12,7 +12,7 @@ Imports Braretix.Plugin
 ''' resource tree, opened with Configure... in the Resources Viewer's network variables, renamed in its details' Name field and given a value, is accepted
 ''' by OK (which writes its configuration properties to the device) and kept in the project saved to the device and opened
 ''' again; the save writes the toolbox reference information to the device too. A project backed up to the device comes back
-''' by Import From Device.
+''' by Import From Device. A status variable not yet given a type is saved.
 ''' </summary>
 Public Class ShortStackResourceTreeTests
 
@@ -41,6 +41,15 @@ Public Class ShortStackResourceTreeTests
                 Dim back = app.DevicePlatform.ImportProjectFromDevice() ' Import From Device
                 Assert.Equal(added.Name, back.ResourceManager.GetResources(GetType(ShortStackNetworkVariableInputResource), True).Single().Name)
             End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub AStatusVariableNotYetGivenATypeIsSaved()
+        Dim status As New ShortStackNetworkVariableStatusResource(0)
+        Using stream As New MemoryStream()
+            Call New Braretix.Shared.Serialization.Xml.XmlFormatter(False).Serialize(stream, status)
+            Assert.True(stream.Length > 0)
+        End Using
     End Sub
 
     Private Shared Sub AddRenameAndSave(connection As Func(Of IDirectConnectionHandler))
