@@ -12,7 +12,7 @@ Imports Braretix.Plugin
 ''' resource tree, opened with Configure... in the Resources Viewer's network variables, renamed in its details' Name field and given a value, is accepted
 ''' by OK (which writes its configuration properties to the device) and kept in the project saved to the device and opened
 ''' again; the save writes the toolbox reference information to the device too. A project backed up to the device comes back
-''' by Import From Device. A status variable not yet given a type is saved.
+''' by Import From Device. A status variable not yet given a type is saved; a copied floating output keeps its reverse action.
 ''' </summary>
 Public Class ShortStackResourceTreeTests
 
@@ -50,6 +50,15 @@ Public Class ShortStackResourceTreeTests
             Call New Braretix.Shared.Serialization.Xml.XmlFormatter(False).Serialize(stream, status)
             Assert.True(stream.Length > 0)
         End Using
+    End Sub
+
+    <Fact>
+    Public Sub ACopiedFloatingOutputKeepsItsReverseAction()
+        Dim source As New ShortStackFloatingOutputResource(0)
+        Dim copy As New ShortStackFloatingOutputResource(1)
+        source.Options.Bits(0).Value = True ' ReverseAction
+        source.CopyTo(copy)
+        Assert.True(copy.Options.Bits(0).Value)
     End Sub
 
     Private Shared Sub AddRenameAndSave(connection As Func(Of IDirectConnectionHandler))
