@@ -48,6 +48,7 @@ Namespace Debug.IP
         Private m_StartDebugFailCount As Integer
         Private m_LastDebugPointReceivedDate As Date
         Private m_CurrentNumberOfLoopsWithoutDebug As Integer
+        Private ReadOnly m_StateLock As New Object
 
         Private m_DebugRefreshTime As Double = 1
         Private m_IntervalMode As DebugIntervalMode = DebugIntervalMode.LoopCount
@@ -192,8 +193,12 @@ Namespace Debug.IP
         End Sub
 
         Public Overrides Sub StopDebugging()
-            If (Me.m_Active) Then
+            Dim stopping As Boolean
+            SyncLock Me.m_StateLock
+                stopping = Me.m_Active
                 Me.m_Active = False
+            End SyncLock
+            If (stopping) Then
                 Me.m_Paused = False
 
                 ' The timer and handler are released before the manager stops, so no keep-alive or
@@ -218,8 +223,10 @@ Namespace Debug.IP
                 ' Pausing tells the device to stop reporting but keeps the manager and handler,
                 ' and m_Active stays True.
                 Me.SendStopDebugMessage()
-                Me.m_KeepAliveTimer.Stop()
-                Me.m_Paused = True
+                SyncLock Me.m_StateLock
+                    Me.m_KeepAliveTimer.Stop()
+                    Me.m_Paused = True
+                End SyncLock
             End If
         End Sub
 
@@ -228,9 +235,11 @@ Namespace Debug.IP
                 ' The loop count carries over from before the pause, so reporting resumes at the
                 ' adapted rate.
                 Me.SendStartDebugMessage()
-                Me.m_KeepAliveTimer.Start()
-                Me.m_Paused = False
-                Me.m_Active = True
+                If (Me.m_Active) Then
+                    Me.m_KeepAliveTimer.Start()
+                    Me.m_Paused = False
+                    Me.m_Active = True
+                End If
             End If
         End Sub
 
@@ -356,10 +365,13 @@ Namespace Debug.IP
 
             ' Four failures may have stopped the session here, and in that case the timer must
             ' stay off. During the initial start m_Active is still False, so the timer is started
-            ' later by InternalStartDebugging.
-            If (Me.m_Active) Then
-                Me.m_KeepAliveTimer.Start()
-            End If
+            ' later by InternalStartDebugging; a paused session's timer is started by
+            ' ResumeDebugging.
+            SyncLock Me.m_StateLock
+                If (Me.m_Active AndAlso Not Me.m_Paused) Then
+                    Me.m_KeepAliveTimer.Start()
+                End If
+            End SyncLock
         End Sub
 
         Private Sub SendStopDebugMessage()
