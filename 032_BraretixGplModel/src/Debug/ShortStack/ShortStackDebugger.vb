@@ -73,6 +73,7 @@ Namespace Debug.ShortStack
         Private m_LastDebugPointReceivedDate As Date
         Private m_CurrentNumberOfLoopsWithoutDebug As Integer
         Private m_DebugRefreshTime As Double = 1
+        Private ReadOnly m_StateLock As New Object
 #End Region
 
 #Region " Properties "
@@ -210,9 +211,13 @@ Namespace Debug.ShortStack
         End Sub
 
         Public Overrides Sub StopDebugging()
-            If m_Active Then
-                ' Update the debugger's state
+            Dim stopping As Boolean
+            SyncLock m_StateLock
+                stopping = m_Active
                 m_Active = False
+            End SyncLock
+            If stopping Then
+                ' Update the debugger's state
                 m_Paused = False
 
                 ' Stop the keep alive timer
@@ -242,11 +247,13 @@ Namespace Debug.ShortStack
                 SendStopDebugMessage()
 
                 ' Stop the keep alive timer
-                m_KeepAliveTimer.Stop()
+                SyncLock m_StateLock
+                    m_KeepAliveTimer.Stop()
 
-                ' Pausing keeps the monitor and its handler attached, so messages that still
-                ' arrive are processed.
-                m_Paused = True
+                    ' Pausing keeps the monitor and its handler attached, so messages that still
+                    ' arrive are processed.
+                    m_Paused = True
+                End SyncLock
             End If
         End Sub
 
@@ -255,11 +262,13 @@ Namespace Debug.ShortStack
                 ' Send the Start Debug message
                 SendStartDebugMessage()
 
-                ' Start the keep alive timer
-                m_KeepAliveTimer.Start()
+                ' Start the keep alive timer, unless the send ended the session
+                If m_Active Then
+                    m_KeepAliveTimer.Start()
 
-                m_Paused = False
-                m_Active = True
+                    m_Paused = False
+                    m_Active = True
+                End If
             End If
         End Sub
 
@@ -376,7 +385,9 @@ Namespace Debug.ShortStack
                 End If
             End Try
 
-            If m_Active Then m_KeepAliveTimer.Start()
+            SyncLock m_StateLock
+                If m_Active AndAlso Not m_Paused Then m_KeepAliveTimer.Start()
+            End SyncLock
         End Sub
 
         Private Sub SendStopDebugMessage()
