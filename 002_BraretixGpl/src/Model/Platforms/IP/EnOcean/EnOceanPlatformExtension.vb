@@ -29,8 +29,8 @@ Namespace Model.Platforms.IP.EnOcean
                 Dim data(CInt(stream.Length - 1)) As Byte
 
                 stream.Read(data, 0, data.Length)
-                ' ASCII decoding turns any byte above 127 into "?".
-                Return System.Text.Encoding.ASCII.GetString(data)
+                ' Decoded as UTF-8, and a leading byte-order mark is dropped.
+                Return System.Text.Encoding.UTF8.GetString(data).TrimStart(ChrW(&HFEFF))
             End Using
         End Function
 
