@@ -33,8 +33,8 @@ Namespace Model.Platforms.IP.MBus
 
                 stream.Read(data, 0, data.Length)
 
-                ' The template is decoded as ASCII, so any non-ASCII byte becomes '?'.
-                template = Encoding.ASCII.GetString(data)
+                ' The template is decoded as UTF-8, and a leading byte-order mark is dropped.
+                template = Encoding.UTF8.GetString(data).TrimStart(ChrW(&HFEFF))
             End Using
 
             Return template
