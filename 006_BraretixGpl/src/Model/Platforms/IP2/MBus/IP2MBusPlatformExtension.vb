@@ -41,7 +41,7 @@ Namespace Model.Platforms.IP2.MBus
                 ' The upper bound is Length - 1, so the array holds exactly Length bytes.
                 Dim templateContent(CInt(stream.Length - 1)) As Byte
                 stream.Read(templateContent, 0, templateContent.Length)
-                Return Encoding.ASCII.GetString(templateContent)
+                Return Encoding.UTF8.GetString(templateContent).TrimStart(ChrW(&HFEFF))
             End Using
 
         End Function
