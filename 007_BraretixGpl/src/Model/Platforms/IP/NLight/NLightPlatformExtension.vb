@@ -50,7 +50,7 @@ Namespace Model.Platforms.IP.NLight
             Using templateStream As IO.Stream = System.Reflection.Assembly.GetExecutingAssembly().GetManifestResourceStream("Braretix.Gpl.NLightDeviceTemplate.xml")
                 Dim res() As Byte = New Byte(CInt(templateStream.Length) - 1) {}
                 templateStream.Read(res, 0, res.Length)
-                Return System.Text.Encoding.ASCII.GetString(res)
+                Return System.Text.Encoding.UTF8.GetString(res).TrimStart(ChrW(&HFEFF))
             End Using
         End Function
 
