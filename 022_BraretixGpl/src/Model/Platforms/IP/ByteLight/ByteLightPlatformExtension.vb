@@ -53,8 +53,8 @@ End Sub
       ' Byte(119), which has 120 elements.
       Dim res() As Byte = New Byte(templateStream.Length - 1) {}
       templateStream.Read(res, 0, res.Length)
-      ' ASCII decoding turns any byte above 127 into "?".
-      Return System.Text.Encoding.ASCII.GetString(res)
+      ' Decoded as UTF-8, and a leading byte-order mark is dropped.
+      Return System.Text.Encoding.UTF8.GetString(res).TrimStart(ChrW(&HFEFF))
     End Using
   End Function
 
