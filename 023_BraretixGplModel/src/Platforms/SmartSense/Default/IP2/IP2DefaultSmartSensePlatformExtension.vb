@@ -55,8 +55,8 @@ Public Class IP2DefaultSmartSensePlatformExtension
             ' holds 1200 bytes.
             Dim buffer(s.Length - 1) As Byte
             s.Read(buffer, 0, buffer.Length)
-            ' The template is decoded as ASCII, so any non-ASCII byte becomes '?'.
-            xml = System.Text.ASCIIEncoding.ASCII.GetString(buffer)
+            ' The template is decoded as UTF-8, and a leading byte-order mark is dropped.
+            xml = System.Text.Encoding.UTF8.GetString(buffer).TrimStart(ChrW(&HFEFF))
         End Using
         Return xml
     End Function
