@@ -57,8 +57,8 @@ Namespace Model.Platforms.IP2.ByteLight
                 ' and fails here.
                 Dim array(CInt(stream.Length - 1)) As Byte
                 stream.Read(array, 0, array.Length)
-                ' Decoded as ASCII, so any non-ASCII byte in the template becomes "?".
-                extension = System.Text.Encoding.ASCII.GetString(array)
+                ' Decoded as UTF-8, and a leading byte-order mark is dropped.
+                extension = System.Text.Encoding.UTF8.GetString(array).TrimStart(ChrW(&HFEFF))
             End Using
 
             Return extension
