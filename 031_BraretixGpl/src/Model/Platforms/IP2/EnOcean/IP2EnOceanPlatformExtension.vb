@@ -34,12 +34,12 @@ Namespace Model.Platforms.IP2.EnOcean
         Public Overrides Function GetDeviceTemplateExtension() As String
             Dim deviceTemplateData As String
             ' The name must match the embedded resource's manifest name, so renaming the file or
-            ' the root namespace means changing this string. The bytes are decoded as ASCII, which
-            ' turns any non-ASCII byte into '?'.
+            ' the root namespace means changing this string. The bytes are decoded as UTF-8, and a
+            ' leading byte-order mark is dropped.
             Using resourceStream = Assembly.GetExecutingAssembly().GetManifestResourceStream("Braretix.Gpl.IP2EnOceanDeviceTemplate.xml")
                 Dim data(resourceStream.Length - 1) As Byte
                 resourceStream.Read(data, 0, data.Length)
-                deviceTemplateData = Text.Encoding.ASCII.GetString(data)
+                deviceTemplateData = Text.Encoding.UTF8.GetString(data).TrimStart(ChrW(&HFEFF))
             End Using
             Return deviceTemplateData
         End Function
