@@ -50,8 +50,8 @@ Namespace Platforms.IP.SmartSense
         ' buffer(0 To 1199).
         Dim buffer(CInt(stream.Length - 1)) As Byte
         stream.Read(buffer, 0, buffer.Length)
-        ' ASCII decoding turns any byte above 127 into "?".
-        xml = System.Text.Encoding.ASCII.GetString(buffer)
+        ' Decoded as UTF-8, and a leading byte-order mark is dropped.
+        xml = System.Text.Encoding.UTF8.GetString(buffer).TrimStart(ChrW(&HFEFF))
       End Using
       Return xml
     End Function
