@@ -129,8 +129,8 @@ Namespace Platforms.IP2.SmartSense
 				' A VB array bound is the upper index, so Length - 1 gives exactly Length bytes.
 				Dim newBuffer(fs.Length - 1) As Byte
 				fs.Read(newBuffer, 0, newBuffer.Length)
-				' Decoded as ASCII, so any byte above 127 becomes '?'.
-				Return System.Text.Encoding.ASCII.GetString(newBuffer)
+				' Decoded as UTF-8, and a leading byte-order mark is dropped.
+				Return System.Text.Encoding.UTF8.GetString(newBuffer).TrimStart(ChrW(&HFEFF))
 			End Using
 		End Function
 
