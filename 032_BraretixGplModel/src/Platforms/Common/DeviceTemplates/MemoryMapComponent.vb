@@ -262,11 +262,11 @@ Namespace Platforms.Common.DeviceTemplates
             m_MinimumVersion = New Version(minVerstr)
 
             Dim requirements As String = XmlTools.GetAttributeValue("requirements", node, [String].Empty)
-            ' Entries are comma-separated, and empty ones are dropped before trimming. So "a, ,b"
-            ' still yields "a", "" and "b".
+            ' Entries are comma-separated and trimmed, and blank ones are dropped. So "a, ,b"
+            ' yields "a" and "b".
             Dim reqArray As String() = requirements.Split(",".ToCharArray(), StringSplitOptions.RemoveEmptyEntries)
             For Each requirement As String In reqArray
-                m_Requirements.Add(requirement.Trim())
+                If requirement.Trim().Length > 0 Then m_Requirements.Add(requirement.Trim())
             Next
         End Sub
 
