@@ -136,7 +136,7 @@ Public Class BacnetIPTimer
             ' Raises the change event only on an actual change, after the resource holds the new
             ' value.
             If oResource.Persist.Value <> value Then
-                Dim ea As New PropertyChangedEventArgs(Me, "Persist", oResource.Persist, value)
+                Dim ea As New PropertyChangedEventArgs(Me, "Persist", oResource.Persist.Value, value)
                 oResource.Persist.Value = value
                 Me.OnPropertyChanged(ea)
             End If
