@@ -167,7 +167,7 @@ Namespace Shapes.Blocks.ShortStack
           ' The change event fires only on a real change. Its arguments are built before the
           ' resource is updated, and the event is raised after.
           If oResource.Persist.Value <> value Then
-            Dim oEvent As New PropertyChangedEventArgs(Me, "Persist", oResource.Persist, value)
+            Dim oEvent As New PropertyChangedEventArgs(Me, "Persist", oResource.Persist.Value, value)
             oResource.Persist.Value = value
             OnPropertyChanged(oEvent)
           End If
