@@ -29,6 +29,26 @@ Public Class GfxCustomBlockTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub AnExportedInputEncapsulatedWithAddStillFeedsMultiplyLeftOutside()
+        Using main As New Forms.Main()
+            main.Show()
+            Application.DoEvents()
+            Dim add As Add = Nothing, multiply As Multiply = Nothing
+            Dim controller = OpenCustomBlockOfAddAndMultiply(main, add, multiply)
+            Dim input = controller.CreateExportedInput(CType(add.InputPorts(0), IInputPort))
+            Assert.True(Block.CreateLink(CType(input, IOutputPort), CType(multiply.InputPorts(1), IInputPort)))
+
+            controller.SelectedObjects = New Object() {input, add} ' the exported input and Add, then Encapsulate In Custom Block
+            controller.EncapsulateSelectionInCustomBlock(False)
+
+            Dim inner = CType(controller.Document, CompositeBlock).Shapes.OfType(Of CompositeBlock)().Single()
+            Dim link = CType(multiply.InputPorts(1), IInputPort).GetIncomingLink()
+            Assert.NotNull(link)
+            Assert.Same(inner, link.FromPort.Block)
+        End Using
+    End Sub
+
     ''' <summary>Encapsulates Add → Multiply of a new project's sheet in a custom block and opens it, as View Content... does.</summary>
     Friend Shared Function OpenCustomBlockOfAddAndMultiply(main As Forms.Main, ByRef add As Add, ByRef multiply As Multiply) As Documents.DrawingDocumentController
         Dim app = CType(GetType(Forms.Main).GetField("m_MainUI", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(main), GplApplication)
