@@ -47,7 +47,7 @@ Namespace Shapes.Blocks.Bacnet
                 Return result
             End If
 
-            Dim resource = CType(objectToEdit.Project.ResourceManager.CreateNextResource(GetType(SmartVueResource), Nothing), SmartVueResource)
+            Dim resource = CType(objectToEdit.Project.ResourceManager.GetResourceInfo(GetType(SmartVueResource), 0, True), SmartVueResource)
 
             If resource Is Nothing Then
                 Return result
