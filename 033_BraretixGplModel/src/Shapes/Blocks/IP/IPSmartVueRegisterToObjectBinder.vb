@@ -275,7 +275,7 @@ Namespace Shapes.Blocks.IP
 			Me.Properties.Add(New IntegerProperty("ObjectIndex", 0, 0))
 			Me.Properties.Add(New IntegerProperty("RegisterModuleIndex", 0, 0))
 			Me.Properties.Add(New IntegerProperty("RegisterIndex", 0, 0))
-			Me.Properties.Add(New IntegerProperty("WritePriority", 0, 0))
+			Me.Properties.Add(New IntegerProperty("WritePriority", 16, 16))
 			Me.Properties.Add(New IntegerProperty("MemoryElement", 0, 0))
 			Me.Properties.Add(New BooleanProperty("OffsetValue", False, False))
 			' 3 is the stored default direction. CreateBlocks tests its bits against
