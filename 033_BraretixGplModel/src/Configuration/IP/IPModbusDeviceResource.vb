@@ -324,10 +324,12 @@ Namespace Configuration.IP
                 otherResources = otherResources.FindAll(Function(res) res IsNot Me)
                 ' Other devices are sorted by address, highest first. A new device then takes one
                 ' more than the highest, so existing addresses 3 and 7 give 8. With no other
-                ' devices, the default of 1 is kept.
+                ' devices, or when the highest already is the network's last address, the default
+                ' of 1 is kept.
                 Dim sortedResources = otherResources.OrderByDescending(Function(res) res.MacAddress.Value)
 
-                If sortedResources.Count > 0 Then
+                Dim maxAddress = If(AttachedNetwork.Value < 0, 255, 247)
+                If sortedResources.Count > 0 AndAlso sortedResources(0).MacAddress.Value < maxAddress Then
                     ' The new address is saved at once, so it is part of the device's stored state
                     ' from setup onward.
                     MacAddress.Value = sortedResources(0).MacAddress.Value + 1
