@@ -489,7 +489,7 @@ Namespace Model.Configuration.IP.EnOcean
                         point.Id.Value = newId
                         CType(point.Id, ObjectProperty).Save()
                     End If
-                Loop While point.Id.Value = 0
+                Loop While point.Id.Value <= 0
             End If
         End Sub
         Protected Function OnQueryEnumMembers(prop As ObjectProperty) As List(Of PropertyEnumMember)
