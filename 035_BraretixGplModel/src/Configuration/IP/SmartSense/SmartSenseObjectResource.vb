@@ -427,6 +427,11 @@ Namespace Configuration.IP.SmartSense
             ' branch runs per change.
             Select Case True
                 Case e.RootEvent.Property Is InputType
+                    ' Every type except motion uses an analog alarm. It is put back before the unit
+                    ' changes, because the unit change updates the analog alarm limits.
+                    If InputType.Value <> SmartSenseInputType.Motion AndAlso TypeOf Me.AlarmProperty.Value Is BacnetIPBInaryAlarm Then
+                        Me.AlarmProperty.Value = New BacnetIPAnalogAlarm
+                    End If
                     Select Case InputType.Value
                         Case SmartSenseInputType.SpaceTemp
                             ' With no project yet, a space temperature keeps its current unit.
