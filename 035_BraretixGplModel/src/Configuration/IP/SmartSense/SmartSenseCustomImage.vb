@@ -115,6 +115,7 @@ Public Class SmartSenseCustomImage
         If (byteArray IsNot Nothing AndAlso byteArray.Length > 0) Then
             Using stream As New IO.MemoryStream()
                 stream.Write(byteArray, 0, byteArray.Length)
+                stream.Position = 0
 
                 Try
                     prop.FastSetValue(Image.FromStream(stream))
@@ -577,6 +578,7 @@ Public Class SmartSenseCustomImage
                 'Round trip to final image file type to mimick what will happen when saving image in project/comp/pgb.
                 Using stream As IO.MemoryStream = New System.IO.MemoryStream()
                     processedImage.Save(stream, System.Drawing.Imaging.ImageFormat.Png)
+                    stream.Position = 0
                     imageToUse = Bitmap.FromStream(stream)
                 End Using
             End Using
