@@ -64,6 +64,8 @@ Namespace Configuration.IP
                 ' quote still finds it.
                 xpath = "//Favorites/Group"
                 xmlGroupView = node.SelectNodes(xpath).Cast(Of XmlNode)().FirstOrDefault(Function(g) g.Attributes("name") IsNot Nothing AndAlso g.Attributes("name").Value = groupView.Name.Value)
+                ' A group without a matching node gets no favorites written.
+                If xmlGroupView Is Nothing Then Continue For
                 For Each favItem As Favorite In groupView.Favorites
                     'We check that it is not a Nothing in case it is not defined
                     If TypeOf favItem.Resource.Value Is IPResource Then
