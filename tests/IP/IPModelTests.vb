@@ -2,7 +2,7 @@ Imports System.Xml
 Imports Braretix.Gpl.Model.Configuration.Common
 Imports Braretix.Gpl.Model.Configuration.IP
 
-''' <summary>The IP family's model (033): generic extension byte order and the SmartVue scene file.</summary>
+''' <summary>The IP family's model (033): generic extension byte order, the SmartVue scene file, light and multi-sensor objects and the LCD screen's favorites.</summary>
 Public Class IPModelTests
 
     Private Shared Function Extension(registers As String) As GenericExtensionInfo
@@ -46,6 +46,22 @@ Public Class IPModelTests
         Assert.Equal("5", node.Attributes("increment").Value)
         Assert.Equal("150", node.Attributes("lowLimitValue").Value)
         Assert.Null(node.Attributes("highLimitValue"))
+    End Sub
+
+    <Fact>
+    Public Sub OnOffLightOutputReadsItsActiveDefaultActionBackAsOne()
+        Dim saved As New BacnetIPLightOutputResource(0)
+        saved.OutputType.Value = LightAndSunblindOutputType.Light230V
+        saved.DefaultAction.Value = 1
+        Dim doc As New XmlDocument()
+        doc.AppendChild(doc.CreateElement("Config"))
+        Dim node = Braretix.Shared.Properties.ObjectXmlHelper.WriteToXmlNode(saved, doc.DocumentElement)
+        Assert.Equal("Active", node.SelectSingleNode("Configuration/RelinquishDefault").InnerText)
+
+        Dim read As New BacnetIPLightOutputResource(0)
+        read.OutputType.Value = LightAndSunblindOutputType.Light230V
+        Braretix.Shared.Properties.ObjectXmlHelper.ReadFromXmlNode(read, node)
+        Assert.Equal(1.0F, read.DefaultAction.Value)
     End Sub
 
 End Class
