@@ -64,4 +64,15 @@ Public Class IPModelTests
         Assert.Equal(1.0F, read.DefaultAction.Value)
     End Sub
 
+    <Fact>
+    Public Sub MultiSensorObjectTurnedFromMotionToIlluminanceTakesLuxAndAnAnalogAlarm()
+        Dim sensor As New BacnetIPMultiSensorObjectResource(0)
+        sensor.InputType.Value = IPMultiSensorInputType.SensorMotion
+        Assert.IsType(Of BacnetIPBInaryAlarm)(sensor.AlarmProperty.Value)
+
+        sensor.InputType.Value = IPMultiSensorInputType.SensorIlluminance
+        Assert.Equal(Braretix.Network.Data.Units.EngineeringUnits.Lux, sensor.ObjectUnit.Value)
+        Assert.IsType(Of BacnetIPAnalogAlarm)(sensor.AlarmProperty.Value)
+    End Sub
+
 End Class
