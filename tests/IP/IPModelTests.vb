@@ -75,4 +75,20 @@ Public Class IPModelTests
         Assert.IsType(Of BacnetIPAnalogAlarm)(sensor.AlarmProperty.Value)
     End Sub
 
+    <Fact>
+    Public Sub LcdScreenIsWrittenWhileAFavoritesGroupHoldsAValue()
+        Dim project As New Braretix.Gpl.Model.Project()
+        project.SetDevicePlatform(New Braretix.Gpl.Model.Platforms.IP.IPPlatform(New Braretix.Network.Data.DynamicDevice(), Nothing))
+        Dim resources = project.ResourceManager
+        Dim group As New Braretix.Gpl.Model.Configuration.FavoriteGroup("Lights")
+        resources.Favorites.Groups.Add(group)
+        Dim lcd = CType(resources.CreateNextResource(GetType(IPLcdScreenResource)), IPLcdScreenResource)
+        group.Favorites.Add(New Braretix.Gpl.Model.Configuration.Favorite(CType(resources.CreateNextResource(GetType(BacnetIPAnalogValueResource)), Braretix.Gpl.Model.Configuration.AdvancedConfigurableResource)))
+
+        Dim doc As New XmlDocument()
+        doc.AppendChild(doc.CreateElement("Config"))
+        Braretix.Shared.Properties.ObjectXmlHelper.WriteToXmlNode(lcd, doc.DocumentElement)
+        Assert.Equal("Lights", doc.SelectSingleNode("//Favorites/Group/Name").InnerText)
+    End Sub
+
 End Class
