@@ -62,6 +62,24 @@ Public Class LexiconTests
         End Using
     End Sub
 
+    ''' <summary>A snippet's enumeration renamed as a workbook translates it keeps its key once saved and opened again.</summary>
+    <Fact>
+    Public Sub ARenamedEnumerationOfASnippetKeepsItsKey()
+        Using folder As New TempFolder()
+            Dim snippetFile = Path.Combine(folder.Path, "Fan.sptx")
+            Dim snippet As New CodeLibrary.CodeSnippetPlaceHolder() With {.Snippet = New Shapes.GraphicalObjectCollection()}
+            Dim speed As New CustomEnumerations.Enumeration("Speed") With {.Name = "Vitesse"}
+            speed.Members.Add(New CustomEnumerations.FixedValueEnumerationMember("Low", 1))
+            snippet.Enumerations.Add(speed)
+            snippet.SaveToFile(snippetFile)
+
+            Dim enumeration = CodeLibrary.CodeSnippetPlaceHolder.FromFile(snippetFile).Enumerations.Single()
+            Assert.Equal("Speed", enumeration.Key)
+            Assert.Equal("Vitesse", enumeration.Name)
+            Assert.Equal("Low", enumeration.Members.Single().TextValue)
+        End Using
+    End Sub
+
     Private Shared Function Files(input As String, output As String) As Dictionary(Of String, Braretix.Gpl.Conversion.Lexicon.FileInfo)
         Return New Dictionary(Of String, Braretix.Gpl.Conversion.Lexicon.FileInfo) From {{input, New FolderBasedOutputFileInfo(input, output)}}
     End Function
