@@ -154,10 +154,10 @@ Namespace Configuration.ShortStack
             buffer(6) = CByte(0)
             ' The reply replaces the request buffer. A Nothing reply means no value came back.
             buffer = DirectCast(DevicePlatform, ShortStackPlatform).SendPrivateTransferMessage(ExplicitMessageType.Read, PrivateTransferService.ReadWriteMemoryElement, buffer)
-            If buffer IsNot Nothing Then
+            If buffer IsNot Nothing AndAlso buffer.Length >= 7 + 4 Then
                 Return BinaryConverter.ToSingle(buffer, 7, Endianness.LittleEndian)
             Else
-                ' Having no reply gives 0, the same as a real zero reading.
+                ' Having no reply, or only an error code, gives 0, the same as a real zero reading.
                 Return 0
             End If
         End Function
