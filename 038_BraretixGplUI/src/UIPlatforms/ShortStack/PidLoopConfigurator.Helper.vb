@@ -61,13 +61,13 @@ Namespace UIPlatforms.ShortStack
             ' A read request carries only the one-byte resource index.
             Dim data(0) As Byte
             Dim operate() As Byte
-            ' Values stay NaN when the device gives no reply.
+            ' Values stay NaN when the device gives no reply or only an error code.
             Dim pid As New PidData(Single.NaN, Single.NaN, Single.NaN)
             data(0) = CByte(DirectCast(PidResource, ResourceUsageInfo).Index)
             operate = DirectCast(Application.DevicePlatform, ShortStackPlatform).SendPrivateTransferMessage(ExplicitMessageType.Read, PrivateTransferService.ReadWritePidData, data)
             ' The reply holds input, setpoint and output as big-endian Singles at offsets 0, 4 and
             ' 8, so it needs at least 12 bytes.
-            If operate IsNot Nothing Then
+            If operate IsNot Nothing AndAlso operate.Length >= 12 Then
                 pid.Input = BinaryConverter.ToSingle(operate, 0, Endianness.BigEndian)
                 pid.Setpoint = BinaryConverter.ToSingle(operate, 4, Endianness.BigEndian)
                 pid.Output = BinaryConverter.ToSingle(operate, 8, Endianness.BigEndian)
