@@ -61,6 +61,19 @@ Public Class ShortStackResourceTreeTests
         Assert.True(copy.Options.Bits(0).Value)
     End Sub
 
+    ''' <summary>A project whose version has a build number above 32767 is backed up, its program properties holding that build.</summary>
+    <Fact>
+    Public Sub BackupToDeviceWritesAVersionBuildAbove32767()
+        GfxLonBuildTests.WithGfxOn("Controller2", Nothing,
+            Sub(app, main, dialogs)
+                app.ProjectManager.Project.Version = "2.1.40000"
+                app.DevicePlatform.ExportProjectToDevice(app.ProjectManager.Project, False) ' Backup To Device, answered Yes
+                Dim entry = CType(app.DevicePlatform, Braretix.Gpl.Model.Platforms.ShortStack.ShortStackPlatform).DeviceTemplate.GetComponent(Of Braretix.Gpl.Model.Platforms.Common.DeviceTemplates.MemoryMapComponent)().GetEntry("ProgramProperties")
+                Dim properties = app.DevicePlatform.Device.GetService(Of Braretix.Network.Data.Lon.ILonService)().ReadFtpFile(entry.FileId, entry.FileOffset, 42)
+                Assert.Equal(New Byte() {2, 1, &H9C, &H40}, properties.Skip(31).Take(4).ToArray()) ' major, minor, then build 40000 big-endian
+            End Sub)
+    End Sub
+
     Private Shared Sub AddRenameAndSave(connection As Func(Of IDirectConnectionHandler))
         GfxLonBuildTests.WithGfxOn("Controller2", connection,
             Sub(app, main, dialogs)
