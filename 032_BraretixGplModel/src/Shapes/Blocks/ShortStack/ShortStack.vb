@@ -350,13 +350,9 @@ Namespace Shapes.Blocks.ShortStack
         ''' <returns></returns>
         ''' <remarks></remarks>
         Public Function GetInputIndexFromPortName(ByVal portName As String) As Integer
-            ' First, remove eventual suffix
-            portName = portName.Replace(OutOfServicePortSuffix, String.Empty)
-            ' Suffixes are removed with Replace, which strips the text wherever it occurs in the
-            ' name, not only at the end. Example: "TempReliability" becomes "Temp", which then
-            ' matches the input whose CustomInputName is Temp.
-            portName = portName.Replace(FaultPortSuffix, String.Empty)
-            portName = portName.Replace(ReliabilityPortSuffix, String.Empty)
+            ' An exact input name wins; otherwise a suffix is matched at the end of the name only.
+            ' Example: "TempReliability" matches the input whose CustomInputName is Temp.
+            Dim suffixMatchIndex As Integer = -1
 
             ' Requires an attached resource. With IndexProperty.Resource set to Nothing, this call
             ' throws.
@@ -365,16 +361,18 @@ Namespace Shapes.Blocks.ShortStack
 
                 ' The update port is not tied to one input, so it matches on the first relation
                 ' and yields the first input's index. That is the same value GetRSSIInputIndex
-                ' returns. Names are compared ignoring case here, while the suffix removal above
-                ' is case-sensitive.
+                ' returns. Names are compared ignoring case.
                 If String.Equals(portName, UpdatePortName, StringComparison.InvariantCultureIgnoreCase) OrElse _rssiRes.CustomInputName.Value.Equals(portName, StringComparison.InvariantCultureIgnoreCase) Then
                     Return _rel.ToResource.Index
                 End If
+                If suffixMatchIndex = -1 AndAlso IsSuffixedPortOfInput(portName, _rssiRes.CustomInputName.Value) Then
+                    suffixMatchIndex = _rel.ToResource.Index
+                End If
             Next
 
-            ' Reached when no input name matches, and when the resource has no inputs at all.
+            ' -1 when no input name matches, and when the resource has no inputs at all.
             ' "RSSI" ends here too, unless an input carries that name.
-            Return -1
+            Return suffixMatchIndex
 
         End Function
 
@@ -405,15 +403,17 @@ Namespace Shapes.Blocks.ShortStack
         ''' <returns></returns>
         ''' <remarks></remarks>
         Public Function GetPortTypeFromPortName(ByVal portName As String) As ShortStackWirelessModulePortType
-            ' Checks run in this order and the first hit wins. The suffix tests use case-sensitive
-            ' Contains anywhere in the name, while Update and RSSI must match the whole name
-            ' ignoring case. Example: "TempFault" gives Fault, "rssi" gives RSSI, and "Temp" falls
-            ' through to Standard.
-            If portName.Contains(OutOfServicePortSuffix) Then
+            ' An input's own name is Standard first. Then checks run in this order and the first hit
+            ' wins. The suffix tests look case-sensitively at the end of the name only, while Update
+            ' and RSSI must match the whole name ignoring case. Example: "TempFault" gives Fault,
+            ' "rssi" gives RSSI, and "Temp" falls through to Standard.
+            If IsInputValuePortName(portName) Then
+                Return ShortStackWirelessModulePortType.Standard
+            ElseIf portName.EndsWith(OutOfServicePortSuffix, StringComparison.Ordinal) Then
                 Return ShortStackWirelessModulePortType.OutOfService
-            ElseIf portName.Contains(FaultPortSuffix) Then
+            ElseIf portName.EndsWith(FaultPortSuffix, StringComparison.Ordinal) Then
                 Return ShortStackWirelessModulePortType.Fault
-            ElseIf portName.Contains(ReliabilityPortSuffix) Then
+            ElseIf portName.EndsWith(ReliabilityPortSuffix, StringComparison.Ordinal) Then
                 Return ShortStackWirelessModulePortType.Reliability
             ElseIf String.Equals(portName, UpdatePortName, StringComparison.InvariantCultureIgnoreCase) Then
                 Return ShortStackWirelessModulePortType.Update
@@ -423,6 +423,27 @@ Namespace Shapes.Blocks.ShortStack
 
             Return ShortStackWirelessModulePortType.Standard
 
+        End Function
+
+        Private Function IsSuffixedPortOfInput(ByVal portName As String, ByVal inputName As String) As Boolean
+            For Each suffix As String In {OutOfServicePortSuffix, FaultPortSuffix, ReliabilityPortSuffix}
+                If String.Equals(portName, inputName & suffix, StringComparison.InvariantCultureIgnoreCase) Then
+                    Return True
+                End If
+            Next
+            Return False
+        End Function
+
+        Private Function IsInputValuePortName(ByVal portName As String) As Boolean
+            If Me.IndexProperty.Resource Is Nothing Then
+                Return False
+            End If
+            For Each _rel As ResourceRelationship In Me.IndexProperty.Resource.GetRelationsAsSource(GetType(ShortStackWirelessInputResource))
+                If CType(_rel.ToResource, ShortStackWirelessInputResource).CustomInputName.Value.Equals(portName, StringComparison.InvariantCultureIgnoreCase) Then
+                    Return True
+                End If
+            Next
+            Return False
         End Function
 
     End Class
