@@ -80,28 +80,24 @@ Namespace Configuration.ShortStack
 
     ''' <summary>
     ''' This is a detached hardware output with index -1 that holds the close output's settings
-    ''' while no real output is bound. It is built lazily: with no linked outputs it gets a Maximum
-    ''' of 10, otherwise it is a copy of the linked output that matches CloseOutput.
+    ''' while no real output is bound. It is built lazily: with no linked output that matches
+    ''' CloseOutput it gets a Maximum of 10, otherwise it is a copy of that output.
     ''' </summary>
     Public ReadOnly Property TemporaryCloseOutput As ShortStackHardwareOutputResource
       Get
         If m_TemporaryCloseOutput Is Nothing Then
           m_TemporaryCloseOutput = New ShortStackHardwareOutputResource(-1)
           m_TemporaryCloseOutput.SetResourceManager(ResourceManager, True)
-          If Me.GetRelationsAsSource(GetType(ShortStackHardwareOutputResource)).Count = 0 Then
+          ' The linked output whose index matches CloseOutput is used. If none matches, the
+          ' default values are used.
+          Dim associatedResource As ShortStackHardwareOutputResource = GetHardwareOutputResource(CInt(Me.CloseOutput.Value))
+          If associatedResource Is Nothing Then
             'Initialize properties to default values
             m_TemporaryCloseOutput.Maximum.Value = 10
           Else
             'Reinitialize properties using associated HardwareOutput resource
-            ' The linked output whose index matches CloseOutput is used. If none matches, the
-            ' default values are used.
-            Dim associatedResource As ShortStackHardwareOutputResource = GetHardwareOutputResource(CInt(Me.CloseOutput.Value))
-            If associatedResource Is Nothing Then
-              m_TemporaryCloseOutput.Maximum.Value = 10
-            Else
-              m_TemporaryCloseOutput.CopyFrom(associatedResource)
-              m_TemporaryCloseOutput.Name = associatedResource.Name
-            End If
+            m_TemporaryCloseOutput.CopyFrom(associatedResource)
+            m_TemporaryCloseOutput.Name = associatedResource.Name
           End If
         End If
         Return m_TemporaryCloseOutput
@@ -118,19 +114,15 @@ Namespace Configuration.ShortStack
           m_TemporaryOpenOutput = New ShortStackHardwareOutputResource(-1)
           m_TemporaryOpenOutput.SetResourceManager(ResourceManager, True)
 
-          If Me.GetRelationsAsSource(GetType(ShortStackHardwareOutputResource)).Count = 0 Then
+          ' Same rule as for the close output, with the linked output matching OpenOutput.
+          Dim associatedResource As ShortStackHardwareOutputResource = GetHardwareOutputResource(CInt(Me.OpenOutput.Value))
+          If associatedResource Is Nothing Then
             'Initialize properties to default values
             m_TemporaryOpenOutput.Maximum.Value = 10
           Else
             'Reinitialize properties using associated HardwareOutput resource
-            ' Same rule as for the close output, with the linked output matching OpenOutput.
-            Dim associatedResource As ShortStackHardwareOutputResource = GetHardwareOutputResource(CInt(Me.OpenOutput.Value))
-            If associatedResource Is Nothing Then
-              m_TemporaryOpenOutput.Maximum.Value = 10
-            Else
-              m_TemporaryOpenOutput.CopyFrom(associatedResource)
-              m_TemporaryOpenOutput.Name = associatedResource.Name
-            End If
+            m_TemporaryOpenOutput.CopyFrom(associatedResource)
+            m_TemporaryOpenOutput.Name = associatedResource.Name
           End If
         End If
         Return m_TemporaryOpenOutput
