@@ -373,7 +373,7 @@ Namespace Configuration.IP.Synchronization
                 End If
             Catch ex2 As Exception
                 'Generally this will be set to a Bacnet error to the file being used...
-                m_Logger.Log(LogLevel.Error, $"Unexpected error while deleting multiple resource files.")
+                m_Logger.Log(LogLevel.Error, $"Unexpected error while deleting multiple resource files.", ex2)
             End Try
         End Sub
 
