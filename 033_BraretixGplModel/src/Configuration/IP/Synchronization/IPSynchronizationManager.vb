@@ -496,12 +496,14 @@ Namespace Configuration.IP.Synchronization
                 End If
 
                 resourcesUpdated.Add(fileEntry.Resource)
-                ' A failure on one resource is logged at Trace level and does not stop the others
-                ' or fail the task.
+                ' A failure on one resource is logged and fails the task, so the project is not
+                ' saved with partial configuration.
                 Try
                     fileEntry.Resource.ReadConfigurationFromDevice(Me.Platform)
                 Catch ex As Exception
-                    m_Logger.Trace(String.Format("Error while updating resource {0}: ", DirectCast(fileEntry.Resource, ResourceUsageInfo).Name), ex)
+                    m_Logger.Error(String.Format("Error while updating resource {0}: ", DirectCast(fileEntry.Resource, ResourceUsageInfo).Name), ex)
+                    syncTask.RunResult.AppendLineToLog(String.Format("ERROR: Error while updating resource '{0}': {1}", DirectCast(fileEntry.Resource, ResourceUsageInfo).Name, ex.Message), True)
+                    Throw
                 End Try
             Next
         End Sub
