@@ -192,11 +192,13 @@ Public Class IPFileDebugger
     Public Overrides Sub PauseDebugging()
         If Not Active Then Exit Sub
 
+        ' The flag is set first so a tick already running sees Active False and does not
+        ' restart the timer or resend the start command.
+        Me.m_Paused = True
         ' Stop the debug file read timer
         Call SendStopDebugMessage()
         ' m_Active stays True, so ResumeDebugging can continue the same session.
         Call m_ReadFileTimer.Stop()
-        Me.m_Paused = True
     End Sub
 
     ''' <summary>
@@ -278,7 +280,7 @@ Public Class IPFileDebugger
             Call ReadDebugFile()
 
             ' Send keep alive every keepAliveUpdateInterval seconds
-            If Date.Now.Subtract(Me.m_LastKeepAliveSentTime).TotalSeconds > KeepAliveUpdateInterval Then
+            If Active AndAlso Date.Now.Subtract(Me.m_LastKeepAliveSentTime).TotalSeconds > KeepAliveUpdateInterval Then
                 ' This path restarts the timer itself. The test is strictly greater than 10 s, so
                 ' at a 1 s refresh the start message goes out about every eleventh tick.
                 Call SendStartDebugMessage()
