@@ -79,7 +79,7 @@ Namespace Platforms.IP
 
         Public Property BacnetObjectType As String
             Get
-                Return m_BacnetObjectType.ToString()
+                Return m_BacnetObjectType
             End Get
             Set(value As String)
                 m_BacnetObjectType = value
