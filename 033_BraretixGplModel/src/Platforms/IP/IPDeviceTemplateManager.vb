@@ -14,8 +14,8 @@ Namespace Platforms.IP
 
         Private Sub New()
             MyBase.ReadDeviceTemplatesFromResource(System.Reflection.Assembly.GetExecutingAssembly(), "IPDeviceTemplates.xml")
-            ' Filtering happens only here, so SetListOfSupportedModelTypes must be called before
-            ' the first access to Instance to have any effect.
+            ' Filtering happens here and in ReloadTemplates, so SetListOfSupportedModelTypes must be
+            ' called before the first access to Instance or a reload to have any effect.
             RemoveUnsupportedModelTypes()
         End Sub
         Public Shared ReadOnly Property Instance As IPDeviceTemplateManager
@@ -97,6 +97,7 @@ Namespace Platforms.IP
 
         Public Overloads Sub ReloadTemplates()
             MyBase.ReadDeviceTemplatesFromResource(System.Reflection.Assembly.GetExecutingAssembly(), "IPDeviceTemplates.xml")
+            RemoveUnsupportedModelTypes()
         End Sub
 
         ''' <summary>
