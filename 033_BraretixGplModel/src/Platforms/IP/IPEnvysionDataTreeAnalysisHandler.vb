@@ -75,8 +75,8 @@ Namespace Platforms.IP
     End Sub
 
     Protected Overrides Sub Update()
-      ' The node stores a one-based index, so a resource at Index 3 is written as 4.
-      LogicalTreeObjectResource.ResourceIndex.FastSetValue(Resource.Index + 1)
+      ' The node stores the resource's own, zero-based index, as the binding helper writes it.
+      LogicalTreeObjectResource.ResourceIndex.FastSetValue(Resource.Index)
       LogicalTreeObjectResource.ResourceIndex.Save()
     End Sub
 
