@@ -539,7 +539,7 @@ Namespace Platforms.IP
             Dim canWriteFileInDevice As Boolean = fileService IsNot Nothing
 
             If Device IsNot Device.GetRoot() Then
-                canWriteFileInDevice = DeviceIsOnline
+                canWriteFileInDevice = canWriteFileInDevice AndAlso DeviceIsOnline
             End If
 
             If canWriteFileInDevice Then
