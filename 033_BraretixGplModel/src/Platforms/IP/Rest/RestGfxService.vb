@@ -53,7 +53,11 @@ Namespace Platforms.IP.Rest
 
         Private Function TryReadErrorMessageFromResponse(response As RestSharp.IRestResponse, ByRef message As String) As Boolean
             Try
-                message = CType(Newtonsoft.Json.Linq.JObject.Parse(response.Content)("details"), String)
+                Dim details As String = CType(Newtonsoft.Json.Linq.JObject.Parse(response.Content)("details"), String)
+                If details Is Nothing Then
+                    Return False
+                End If
+                message = details
             Catch ex As Exception
                 Return False
             End Try
@@ -297,7 +301,7 @@ Namespace Platforms.IP.Rest
             Dim request As New GenericXmlBodyPostRequest() With {
                 .ApiVersions = {1UI},
                 .ResourcePath = StartDebugRestPath,
-                .BodyXml = "<Debug><ResourceIndex>1</ResourceIndex><UpdateRate>1.0</UpdateRate></Debug>"
+                .BodyXml = "<Debug><ResourceIndex>1</ResourceIndex><UpdateRate>" & updateRate.ToString("0.0######", System.Globalization.CultureInfo.InvariantCulture) & "</UpdateRate></Debug>"
             }
 
             Owner.GetService(Of IRestCommunicationService)().SendRequest(request)
