@@ -306,7 +306,7 @@ Namespace Shapes.Blocks.IP
       MyBase.InputPorts.Add(New InputPort(Me, "TriggerBroadcast", PortType.Digital, False, 6))
       MyBase.InputPorts.Add(New InputPort(Me, "TriggerTrendLog", PortType.Digital, False, 7))
       'alarm inhibit port
-      MyBase.InputPorts.Add(New InputPort(Me, "AlarmInhibit", PortType.Digital, False, 5))
+      MyBase.InputPorts.Add(New InputPort(Me, "AlarmInhibit", PortType.Digital, False, 8))
       MyBase.InputPorts.Add(New InputPort(Me, "Color", PortType.Digital, False, 13))
 
       'Output Ports
