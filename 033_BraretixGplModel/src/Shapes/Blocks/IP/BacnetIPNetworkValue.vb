@@ -296,17 +296,17 @@ Namespace Shapes.Blocks.IP
       If resource IsNot Nothing Then
         Dim MyBlockState = New BlockState(Me)
         ' Direction is tested as bit flags. A direction holding both Read and Write makes both
-        ' values True: Output and Input are then shown and the Priority input is hidden.
+        ' values True: Output and Input are then shown and the Priority input is shown.
         Dim IsReadable As Boolean = (resource.Direction And BacnetIPNetworkValueDirection.Read) = BacnetIPNetworkValueDirection.Read
         Dim IsWritable As Boolean = (resource.Direction And BacnetIPNetworkValueDirection.Write) = BacnetIPNetworkValueDirection.Write
 
         OutputOutput.SetIsPrimary(IsReadable)
         OutputOutput.SetProgramOnly(Not IsReadable)
         InputInput.SetProgramOnly(Not IsWritable)
-        ' For a read-only direction the Priority input is both program-only and visible. For any
-        ' other direction it is neither.
-        PriorityInput.SetProgramOnly(IsReadable AndAlso Not IsWritable)
-        PriorityInput.Visible = IsReadable AndAlso Not IsWritable
+        ' For a writable direction the Priority input is shown and not program-only. For a
+        ' read-only direction it is program-only and hidden.
+        PriorityInput.SetProgramOnly(Not IsWritable)
+        PriorityInput.Visible = IsWritable
 
         ' The Priority and Reliability outputs are program-only unless the operation is
         ' RemoteObject.
