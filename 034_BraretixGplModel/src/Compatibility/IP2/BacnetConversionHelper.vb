@@ -35,6 +35,7 @@ Namespace Compatibility.IP2
 		Public Function ConvertNetworkValueToIP2(fromResource As BacnetIPNetworkValueResource, project As Project, platform As Platforms.Platform) As IP2BacnetNetworkValueResource
 			' The policy is resolved before the value is created, so a failed policy lookup or
 			' creation returns Nothing before any value resource exists.
+			Dim existingPolicies As List(Of IP2BacnetNetworkPolicyResource) = project.ResourceManager.GetResources(Of IP2BacnetNetworkPolicyResource)(True).ToList()
 			Dim networkPolicy As IP2BacnetNetworkPolicyResource = Me.GetOrCreateIP2NetworkPolicyResource(fromResource, project)
 			If networkPolicy Is Nothing Then
 				Return Nothing
@@ -42,6 +43,9 @@ Namespace Compatibility.IP2
 
 			Dim networkValue As IP2BacnetNetworkValueResource = Me.CreateIP2NetworkValueResource(fromResource, project)
 			If networkValue Is Nothing Then
+				If Not existingPolicies.Contains(networkPolicy) Then
+					networkPolicy.Delete()
+				End If
 				Return Nothing
 			End If
 
