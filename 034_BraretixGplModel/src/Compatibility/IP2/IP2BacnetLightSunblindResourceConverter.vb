@@ -315,7 +315,7 @@ Namespace Compatibility.IP2
             ' Nothing.
             If modules.Count = 0 Then
                 '<=== CREATE RESOURCE
-                Dim [module] = CType(project.ResourceManager.CreateNextResource(GetType(BacnetIPLightAndSunblindModuleResource), Nothing, String.Empty, True), BacnetIPLightAndSunblindModuleResource)
+                Dim [module] = CType(project.ResourceManager.CreateNextResource(GetType(IP2BacnetLightAndSunblindModuleResource), Nothing, String.Empty, True), IP2BacnetLightAndSunblindModuleResource)
 
                 project.ResourceManager.AddResourceInfo([module])
 
