@@ -119,12 +119,19 @@ Namespace Configuration.IP2.ChangeDetection
 
         Protected Overrides Sub SetItem(ByVal index As Integer, ByVal item As ChangeDetectionResult)
             SyncLock Me.SyncRoot
+                ' When the item at index has the same identifier, its removal frees that slot.
+                Dim sameSlot As Boolean = ChangeIdentifier.AreEqual(Me.Item(index).Identifier, item.Identifier)
+
                 Me.PrepareForItemAddition(item, index)
 
                 ' Check if we should keep the item.
                 If Not Me.ShouldKeepItem(item) Then Return
 
-                MyBase.SetItem(index, item)
+                If sameSlot Then
+                    MyBase.Insert(index, item)
+                Else
+                    MyBase.SetItem(index, item)
+                End If
             End SyncLock
         End Sub
 
