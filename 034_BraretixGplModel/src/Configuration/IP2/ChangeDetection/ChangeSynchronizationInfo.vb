@@ -121,12 +121,12 @@ Namespace Configuration.IP2.ChangeDetection
                             ByVal description As String)
             ' If a new state was specified then add a time stamp for that state.
             If Me.m_State <> state Then
-                Dim oldStateText As String = Me.m_State
+                Dim oldState As ChangeSynchronizationState = Me.m_State
                 Me.m_State = state
                 ' The stamp is stored before the event is raised, so handlers already see the new
                 ' time.
                 Me.StateTimeStamps(state) = Date.Now
-                RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs(Me, "State", oldStateText, state))
+                RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs(Me, "State", oldState, state))
             End If
 
             ' If no description was specified then use default description.
