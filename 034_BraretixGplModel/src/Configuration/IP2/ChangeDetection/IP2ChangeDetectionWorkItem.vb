@@ -73,7 +73,7 @@ Namespace Configuration.IP2.ChangeDetection
                 Dim deviceConfig As IResourceConfigurationData = Nothing
 
                 '//Get device configuration
-                If devicesConfigsById.TryGetValue(res.Id, deviceConfig) Then
+                If Not String.IsNullOrEmpty(res.Id) AndAlso devicesConfigsById.TryGetValue(res.Id, deviceConfig) Then
                     ' The handler may have filled info before answering that nothing changes, so
                     ' info is reset. A Nothing info still produces a result below.
                     If Not ChangeDetectionManager.IsTypeEligibleToChangeDetection(res.GetType) OrElse
