@@ -173,6 +173,9 @@ Namespace Configuration.IP2.ChangeDetection
 		''' </summary>
 		Private Sub CleanupReferences(ByVal config As Newtonsoft.Json.Linq.JObject)
 			Dim references As Newtonsoft.Json.Linq.JArray = Braretix.Shared.Json.JsonTools.SelectToken(Of Newtonsoft.Json.Linq.JArray)(config, "references")
+			If references Is Nothing Then
+				Return
+			End If
 
 			' ToList takes a snapshot because Remove changes the array being walked; entries that
 			' are not JSON objects are skipped.
@@ -201,6 +204,9 @@ Namespace Configuration.IP2.ChangeDetection
 
 		Private Sub NormalizeAlarm(ByVal config As Newtonsoft.Json.Linq.JObject)
 			Dim references As Newtonsoft.Json.Linq.JArray = Braretix.Shared.Json.JsonTools.SelectToken(Of Newtonsoft.Json.Linq.JArray)(config, "references")
+			If references Is Nothing Then
+				Return
+			End If
 
 			For Each reference As Newtonsoft.Json.Linq.JObject In references.OfType(Of Newtonsoft.Json.Linq.JObject)().ToList()
 				If (ShouldNormalizeAlarm(reference)) Then
