@@ -286,6 +286,7 @@ Namespace Configuration.IP2.ChangeDetection
                 If TypeOf remoteResourceRefBody Is JValue AndAlso remoteResourceRefBodyContentAsLiteral.Type = JTokenType.Null Then
                     ' looks like a refresh/subscribe call -> replace the body with empty object
                     remoteResourceRefBodyContent = New JObject()
+                    remoteResourceReference("body") = remoteResourceRefBodyContent
                 Else
                     Throw New JSonReadException(remoteResourceReference, "body", "Failed to read reference's body as object")
                 End If
@@ -320,7 +321,7 @@ Namespace Configuration.IP2.ChangeDetection
                 ' The url's type name is matched against the known names ignoring case, and the
                 ' enum name is written instead.
                 Dim parsedPair As KeyValuePair(Of ObjectType, String)? = IP2BacnetNetworkValueResource.RemoteObjectTypesParameters.FirstOrDefault(Function(p) String.Equals(p.Value, CStr(remoteObjectType), StringComparison.InvariantCultureIgnoreCase))
-                If parsedPair.HasValue Then
+                If parsedPair.HasValue AndAlso parsedPair.Value.Value IsNot Nothing Then
                     remoteObjectType = parsedPair.Value.Key.ToString()
                 End If
             End If
