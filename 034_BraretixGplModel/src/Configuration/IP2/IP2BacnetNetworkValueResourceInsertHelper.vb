@@ -160,10 +160,9 @@ Namespace Configuration.IP2
                         projectPolicy.Save()
                     End If
 
+                    ' Finally, assign the network policy
+                    projectNetworkValueResource.Policy.Value = projectPolicy.Index
                 End If
-
-                ' Finally, assign the network policy
-                projectNetworkValueResource.Policy.Value = projectPolicy.Index
             End If
 
 
