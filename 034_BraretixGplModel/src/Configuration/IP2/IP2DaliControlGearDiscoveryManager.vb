@@ -336,11 +336,13 @@ Namespace Configuration.IP2
     Public Sub StopDiscovery()
       Logger.Trace("StopDiscovery (start)")
 
-      If m_CancellationTokenSource IsNot Nothing Then
-        Logger.Trace("StopDiscovery (canceling token)")
+      SyncLock Me
+        If m_CancellationTokenSource IsNot Nothing Then
+          Logger.Trace("StopDiscovery (canceling token)")
 
-        m_CancellationTokenSource.Cancel()
-      End If
+          m_CancellationTokenSource.Cancel()
+        End If
+      End SyncLock
 
       Logger.Trace("StopDiscovery (done)")
     End Sub
