@@ -180,8 +180,9 @@ Namespace Configuration.IP2
             Dim stream = New MemoryStream()
             ' The preview is copied into a new Bitmap and then encoded as PNG into the entry
             ' stream.
-            Dim bmp = New Bitmap(Me.GetAboutImagePreview())
-            bmp.Save(stream, ImageFormat.Png)
+            Using bmp = New Bitmap(Me.GetAboutImagePreview())
+                bmp.Save(stream, ImageFormat.Png)
+            End Using
             Return New DeviceFileEntry(fileNameWithPath, stream, False, Me)
         End Function
 
@@ -343,8 +344,9 @@ Namespace Configuration.IP2
 
         Private Function GetAboutImageFileData() As Byte()
             Using stream As New MemoryStream()
-                Dim bmp = New Bitmap(Me.GetAboutImagePreview())
-                bmp.Save(stream, ImageFormat.Png)
+                Using bmp = New Bitmap(Me.GetAboutImagePreview())
+                    bmp.Save(stream, ImageFormat.Png)
+                End Using
 
                 Return stream.ToArray()
             End Using
