@@ -28,7 +28,7 @@ Namespace Configuration.IP2
 		''' <param name="name">object name</param>
 		''' <returns>runtime object or <c>Nothing</c> if not found</returns>
 		Public Function GetObject(name As String) As IP2RuntimeObject
-			Return Me.FirstOrDefault(Function(o As IP2RuntimeObject) Object.Equals(o.Name, name))
+			Return Me.FirstOrDefault(Function(o As IP2RuntimeObject) Object.Equals(o.Name.Value, name))
 		End Function
 
 		''' <summary>
