@@ -343,9 +343,13 @@ Namespace Configuration.IP2
 
     Private Function ProvideRuntimeObjects() As IP2RuntimeObjectCollection Implements IIP2RuntimeObjectsProvider.ProvideRuntimeObjects
       Dim identifier As New IP2RuntimeObjectSimpleIdentifier(IP2RuntimeObjectType.SortNumericArray, Me.GetRuntimeId())
-      ' Requires a selected array, because GetArrayResource() returns Nothing otherwise. The path
-      ' matches the array's own "Write" runtime object.
-      Dim rtPath As String = Me.GetArrayResource().GetRuntimeObjectPathFromRequest("Write")
+      ' With no selected array, GetArrayResource() returns Nothing and no runtime object is
+      ' provided. The path matches the array's own "Write" runtime object.
+      Dim arrayResource As IP2ControlNumericArrayResource = Me.GetArrayResource()
+      If arrayResource Is Nothing Then
+        Return New IP2RuntimeObjectCollection()
+      End If
+      Dim rtPath As String = arrayResource.GetRuntimeObjectPathFromRequest("Write")
       Return New IP2RuntimeObjectCollection(New IP2RuntimeObject() {
                                             Me.CreateRuntimeObject(identifier, rtPath)
                                            })
