@@ -290,13 +290,13 @@ Namespace Configuration.IP2.Resource.Extensions
             ' These values are set before any check, so every False path leaves resourceType as
             ' Nothing and resourceIndex as -1.
             resourceIndex = -1
-            ' The two alternatives are anchored separately: the first only at the start, the
-            ' second only at the end. The greedy name group takes everything up to the last hyphen
-            ' that is followed by digits. For example, "Zone-A-12" gives name "Zone-A" and number
+            ' Both alternatives are anchored at the start and at the end of the id. The greedy
+            ' name group takes everything up to the last hyphen that is followed by digits and
+            ' nothing else. For example, "Zone-A-12" gives name "Zone-A" and number
             ' 12, "Schedule-3" gives "Schedule" and 3, and "Schedule" gives only a name. An empty
             ' id matches neither alternative, so the method returns False. A null id is not caught
             ' here, because Regex.Match throws before the Try block.
-            Dim match As Text.RegularExpressions.Match = System.Text.RegularExpressions.Regex.Match(id, "^(?:(?<ResourceName>.+)-(?<ResourceNumber>\d+))|(?<ResourceName>.+)$")
+            Dim match As Text.RegularExpressions.Match = System.Text.RegularExpressions.Regex.Match(id, "^(?:(?<ResourceName>.+)-(?<ResourceNumber>\d+)|(?<ResourceName>.+))$")
             If Not match.Success Then
                 Return False
             End If
@@ -391,7 +391,7 @@ Namespace Configuration.IP2.Resource.Extensions
         ''' Gets this <see cref="IIP2Resource"/>'s identity key siblings.
         ''' <para>
         ''' Returns the objects from the same identity family that belong to the same resource manager,
-        ''' except <paramref name="thisResource"/> itself.
+        ''' <paramref name="thisResource"/> itself included: the uniqueness check counts it.
         ''' </para>
         ''' </summary>
         ''' <param name="thisResource">This <see cref="IIP2Resource"/>.</param>
