@@ -456,7 +456,7 @@ Namespace Configuration.IP2.Synchronization
             ' result is rejected.
             Dim batchContext As IP2BatchConfigurationContext = TryCast(batchResult.Request.Context, IP2BatchConfigurationContext)
             If batchContext Is Nothing Then
-                Throw New ArgumentException($"Configuration result for {batchResult.Request?.Context.Name} cannot be unpackaged to batch entry results", "batchResult")
+                Throw New ArgumentException($"Configuration result for {batchResult.Request?.Context?.Name} cannot be unpackaged to batch entry results", "batchResult")
             End If
 
             ' When the whole call failed, every batched request gets the same wrapped failure, one
