@@ -175,7 +175,7 @@ Namespace Configuration.IP2.Synchronization
                 Dim resourceConfigurationRequest = writeRequests.FirstOrDefault(Function(r) resource.ConfigurationDataHandler.IsGfxWriteRequest(r))
                 Dim linkRequests = writeRequests.Where(Function(r) r IsNot resourceConfigurationRequest AndAlso TryCast(r.Context, IP2ResourceConfigurationContext)?.Resource Is resource).ToList()
 
-                Dim deviceConfiguration As GfxServiceDeviceConfigurationInfo = TryFindRequestDeviceGfxConfiguration(resourceConfigurationRequest, ignoredDevices)
+                Dim deviceConfiguration As GfxServiceDeviceConfigurationInfo = If(resourceConfigurationRequest Is Nothing, Nothing, TryFindRequestDeviceGfxConfiguration(resourceConfigurationRequest, ignoredDevices))
                 ' The device configuration is claimed before the checks below. A resource that is
                 ' skipped or not configured therefore keeps its device configuration instead of
                 ' having it deleted.
@@ -207,7 +207,7 @@ Namespace Configuration.IP2.Synchronization
 
                         ' Requests mapped to False would not change the device and are dropped.
                         ' Requests absent from the result stay in the list and are written.
-                        Dim dataIsDifferent = resource.ConfigurationDataHandler.WouldWriteRequestsGenerateConfigurationChanges(writeRequests, deviceData)
+                        Dim dataIsDifferent = resource.ConfigurationDataHandler.WouldWriteRequestsGenerateConfigurationChanges(allWriteRequests, deviceData)
 
                         For Each dataIsDifferentKvP In dataIsDifferent
                             Dim request = dataIsDifferentKvP.Key
