@@ -37,14 +37,12 @@ Namespace Configuration.IP2.Synchronization
 #Region "Methods"
 
         Public Function CanPackageRequest(request As IP2ConfigurationRequest) As Boolean
-            ' Only resource-context requests with no headers and either no body or a JSON
-            ' SimpleBodyCreationInfo body pass.
+            ' Only resource-context requests with no headers and a JSON SimpleBodyCreationInfo body
+            ' pass; a request with no body is refused.
             If TypeOf (request.Context) IsNot IP2ResourceConfigurationContext Then Return False
             If Not request.Data.Headers.Count = 0 Then Return False
-            If request.Data.Body IsNot Nothing Then
-                If TypeOf request.Data.Body IsNot SimpleBodyCreationInfo Then Return False
-                If CType(request.Data.Body, SimpleBodyCreationInfo).Encoding <> BodyType.JsonString Then Return False
-            End If
+            If TypeOf request.Data.Body IsNot SimpleBodyCreationInfo Then Return False
+            If CType(request.Data.Body, SimpleBodyCreationInfo).Encoding <> BodyType.JsonString Then Return False
             Return True
         End Function
 
@@ -153,7 +151,7 @@ Namespace Configuration.IP2.Synchronization
                     End Select
                 Else
                     ' A request with no body also ends here, with an empty type name in the
-                    ' message. CanPackageRequest accepts such a request, but it cannot be written.
+                    ' message. CanPackageRequest rejects such a request, as it cannot be written.
                     Throw New InvalidOperationException($"{writeRequest.Data.Body?.GetType().FullName} is not a supported body type for resource configuration.")
                 End If
 
