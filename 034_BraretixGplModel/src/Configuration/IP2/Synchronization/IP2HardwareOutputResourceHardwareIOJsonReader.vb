@@ -131,22 +131,22 @@ Namespace Configuration.IP2.Synchronization
         ''' </summary>
         Private Sub ReadDuoUseTriacFromJObject(node As JContainer)
 
-            Dim jsonPath As String = AttributeResolver.GetJsonPropertyName(ObjectToRead.Default)
+            Dim jsonPath As String = AttributeResolver.GetJsonPropertyName(ObjectToRead.DuoUseTriac)
             Dim defaultValue As String = Nothing
             If Json.JsonTools.ReadIfAvailable(node, jsonPath, defaultValue) Then
                 ' "Default" or an absent property leaves DuoUseTriac unchanged. "Duo24Vac" ->
-                ' False, "Duo12Vdc" -> True. Any other text throws JSonReadException to the
-                ' caller.
+                ' True, "Duo12Vdc" -> False, as the writer maps them. Any other text throws
+                ' JSonReadException to the caller.
                 Select Case defaultValue
 
                     Case "Default"
 
                     Case "Duo24Vac"
-                        ObjectToRead.DuoUseTriac.FastSetValue(False)
+                        ObjectToRead.DuoUseTriac.FastSetValue(True)
                         Return
 
                     Case "Duo12Vdc"
-                        ObjectToRead.DuoUseTriac.FastSetValue(True)
+                        ObjectToRead.DuoUseTriac.FastSetValue(False)
                         Return
 
                     Case Else
