@@ -65,6 +65,9 @@ Namespace Configuration.IP2.Synchronization
         Protected Overrides Sub OnBeginRead()
             MyBase.OnBeginRead()
 
+            ' No network entry has been read yet for this object
+            m_AttachedNetworkKey = Nothing
+
             ' Make sure our local state has the correct root reader reference and event handlers to perform the network resolution
             SetRootReader(RootNode)
 
