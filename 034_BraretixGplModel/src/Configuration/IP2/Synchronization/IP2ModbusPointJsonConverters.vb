@@ -263,15 +263,19 @@ Namespace Configuration.IP2.Synchronization
 
         ''' <summary>
         ''' For DigitalValue the stored Single is written as a JSON boolean: any value other than 0
-        ''' gives true. For example, 1.0 gives true and 0.0 gives false, and NaN also gives true
-        ''' because NaN &lt;&gt; 0 holds. Other types are written as the Single itself.
+        ''' gives true. For example, 1.0 gives true and 0.0 gives false, and NaN, the unset value,
+        ''' is written as null. Other types are written as the Single itself.
         ''' </summary>
         Private Sub WriteDefaultValueToJObject(node As JContainer)
             Dim value As Object = ObjectToWrite.DefaultValue.Value
             Dim jsonPropertyName = AttributeResolver.GetJsonPropertyName(ObjectToWrite.DefaultValue)
             Select Case ObjectToWrite.DataType.Value
                 Case ModbusPointDataType.Bit
-                    value = (ObjectToWrite.DefaultValue.Value <> 0)
+                    If Single.IsNaN(ObjectToWrite.DefaultValue.Value) Then
+                        value = Nothing
+                    Else
+                        value = (ObjectToWrite.DefaultValue.Value <> 0)
+                    End If
             End Select
             JsonTools.WriteElementValueFromPath(node, jsonPropertyName, value)
         End Sub
