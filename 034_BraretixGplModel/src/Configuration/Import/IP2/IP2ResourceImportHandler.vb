@@ -545,9 +545,8 @@ Namespace Configuration.Import.IP2
         Private Function GetDeviceGfxConfigurations() As List(Of GfxServiceDeviceConfigurationInfo)
             Dim result As New List(Of GfxServiceDeviceConfigurationInfo)
 
-            ' Any failure yields an empty or partially filled list: offline device, missing
-            ' request definition, or unparsable reply. Callers cannot tell "nothing stored" from
-            ' "could not ask".
+            ' Any failure is passed on to the caller: offline device, missing request definition,
+            ' or unparsable reply. Callers can thus tell "nothing stored" from "could not ask".
             Try
                 Dim json As JObject = JObject.Parse(MyClass.ExecuteGfxConfigurationListRequest().Content)
                 For Each configToken As JProperty In json.Properties()
@@ -560,7 +559,7 @@ Namespace Configuration.Import.IP2
                     End If
                 Next
             Catch ex As Exception
-
+                Throw
             End Try
 
             Return result
@@ -617,7 +616,7 @@ Namespace Configuration.Import.IP2
             If m_GfxConfigurationListRequestResponse.IsActive Then Return m_GfxConfigurationListRequestResponse.Value
 
             ' The platform must define a "List" request for "Configuration". Otherwise this
-            ' throws, and GetDeviceGfxConfigurations turns that into an empty list.
+            ' throws, and GetDeviceGfxConfigurations passes that on to its caller.
             Dim listRequestInfo As DeviceRestComponentRequestInfo = DeviceRestComponent.GetComponentRequestFromName(Me.Platform, "Configuration", "List")
             If listRequestInfo Is Nothing Then _
                 Throw New InvalidOperationException("Expecting definition of configuration list request")
