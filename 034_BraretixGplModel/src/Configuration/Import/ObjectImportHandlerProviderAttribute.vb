@@ -123,10 +123,10 @@ Namespace Configuration.Import
 
             ' The parameter must accept a Project, and the return type must be assignable to
             ' ImportHandler.
-            Dim methodAcceptsProjectOnlyCriteria As Boolean = (methodInfo IsNot Nothing AndAlso methodInfo.GetParameters.Length = 1 AndAlso GetType(Project).IsAssignableFrom(methodInfo.GetParameters(0).ParameterType) AndAlso GetType(ImportHandler).IsAssignableFrom(methodInfo.ReturnType))
+            Dim methodAcceptsProjectOnlyCriteria As Boolean = (methodInfo IsNot Nothing AndAlso methodInfo.GetParameters.Length = 1 AndAlso methodInfo.GetParameters(0).ParameterType.IsAssignableFrom(GetType(Project)) AndAlso GetType(ImportHandler).IsAssignableFrom(methodInfo.ReturnType))
 
             ' The second parameter must be exactly String. A base or derived type fails this test.
-            Dim methodAcceptsProjectAndContextCriteria As Boolean = (methodInfo IsNot Nothing AndAlso methodInfo.GetParameters.Length = 2 AndAlso GetType(Project).IsAssignableFrom(methodInfo.GetParameters(0).ParameterType) AndAlso GetType(String) Is methodInfo.GetParameters(1).ParameterType AndAlso GetType(ImportHandler).IsAssignableFrom(methodInfo.ReturnType))
+            Dim methodAcceptsProjectAndContextCriteria As Boolean = (methodInfo IsNot Nothing AndAlso methodInfo.GetParameters.Length = 2 AndAlso methodInfo.GetParameters(0).ParameterType.IsAssignableFrom(GetType(Project)) AndAlso GetType(String) Is methodInfo.GetParameters(1).ParameterType AndAlso GetType(ImportHandler).IsAssignableFrom(methodInfo.ReturnType))
             ' An empty context is treated the same as no context.
             Dim cotextProvided As Boolean = Not String.IsNullOrEmpty(context)
 
