@@ -160,7 +160,7 @@ Namespace Platforms.IP2
                     m_DeviceInformationInitialized = True
                 End If
 
-                Return Platform.Device.GetService(Of RestDeviceInformationService)().OsVersion
+                Return Platform.Device.GetService(Of RestDeviceInformationService)()?.OsVersion
             End Get
         End Property
 
@@ -175,7 +175,7 @@ Namespace Platforms.IP2
                     m_DeviceInformationInitialized = True
                 End If
 
-                Return Platform.Device.GetService(Of RestDeviceInformationService)().DeviceInstance
+                Return (Platform.Device.GetService(Of RestDeviceInformationService)()?.DeviceInstance).GetValueOrDefault()
             End Get
         End Property
 
@@ -190,7 +190,7 @@ Namespace Platforms.IP2
                     m_DeviceInformationInitialized = True
                 End If
 
-                Return Platform.Device.GetService(Of RestDeviceInformationService)().FrameworkVersion
+                Return Platform.Device.GetService(Of RestDeviceInformationService)()?.FrameworkVersion
             End Get
         End Property
 
