@@ -125,10 +125,13 @@ Namespace Platforms.IP2
         End Property
 
         ''' <summary>
-        ''' Unlike the constructor, this does not call RemoveUnsupportedModelTypes.
+        ''' Like the constructor, this also calls RemoveUnsupportedModelTypes.
         ''' </summary>
         Public Sub ReloadTemplates()
             ReadDeviceTemplatesFromResource(System.Reflection.Assembly.GetExecutingAssembly(), "IP2DeviceTemplates.xml")
+
+            ' remove unsupported device templates based on supported ODM Model Types
+            RemoveUnsupportedModelTypes()
         End Sub
 
         Public Overrides Function GetGenericTypeForUnknownComponentNode(componentNode As XmlNode) As Type
