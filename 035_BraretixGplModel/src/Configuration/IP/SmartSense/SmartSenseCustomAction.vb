@@ -189,8 +189,8 @@ Namespace Configuration.IP.SmartSense
 
 		Public Sub SetupCustomAction()
 
-			' Setup runs at most once, and only after a manager with a device platform is
-			' attached. The flag is set first so a re-entrant call does not repeat setup.
+			' Setup runs once per owning manager, and only after a manager with a device platform
+			' is attached. The flag is set first so a re-entrant call does not repeat setup.
 			If Not m_Initialized AndAlso CustomActionManager?.DevicePlatform IsNot Nothing Then
 
 				m_Initialized = True
@@ -224,6 +224,7 @@ Namespace Configuration.IP.SmartSense
 				' ValueManager is no longer used.
 				If oldValue IsNot Nothing AndAlso OwnershipManagementEnabled Then
 					ReleaseOwnership()
+					m_Initialized = False
 				End If
 
 				m_CustomActionManager = manager
@@ -466,7 +467,7 @@ Namespace Configuration.IP.SmartSense
 			While customActionNameTaken OrElse valueNameTaken
 
 				index += 1
-				uniqueName = String.Format(baseName & " {0}", index)
+				uniqueName = String.Format("{0} {1}", baseName, index)
 				customAction = CustomActionManager.GetCustomAction(uniqueName)
 				existingValue = ValueManager.GetValue(uniqueName)
 
