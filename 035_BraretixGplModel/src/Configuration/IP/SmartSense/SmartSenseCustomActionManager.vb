@@ -355,11 +355,13 @@ Namespace Configuration.IP.SmartSense
       'Notify other objects that we deleted a custom action
       OnCustomActionRemoved(New SmartSenseCustomActionEventArgs(e.Element))
 
+      'If the custom action was reloaded from a configuration file. Try to release it so that it can be reused by another custom action.
+      For i = e.Element.Users.Count - 1 To 0 Step -1
+        e.Element.Users.Remove(e.Element.Users(i))
+      Next
+
       'Remove the current object as the owner
       e.Element.SetCustomActionManager(Nothing, False)
-
-      'If the custom action was reloaded from a configuration file. Try to release it so that it can be reused by another custom action.
-      ReleaseCustomAction(e.Element.ActionId)
 
     End Sub
 
