@@ -384,9 +384,11 @@ Namespace Configuration.IP.SmartSense
             ' image attached to this manager.
             OnCustomImageRemoved(New SmartSenseCustomImageEventArgs(e.Element))
 
-            e.Element.SetCustomImageManager(Nothing, False)
+            For i As Integer = e.Element.Users.Count - 1 To 0 Step -1
+                e.Element.Users.Remove(e.Element.Users(i))
+            Next
 
-            ReleaseCustomImage(e.Element.Index)
+            e.Element.SetCustomImageManager(Nothing, False)
 
         End Sub
 
