@@ -332,6 +332,7 @@ Namespace Configuration.IP.SmartSense
                 ' Enumeration does not exist
                 ' Set Enumeration Full Key property value to Empty, otherwise it will be invalid
                 EnumerationFullKey.Value = String.Empty
+                Me.AcquireEnumeration()
                 Return
             End If
 
