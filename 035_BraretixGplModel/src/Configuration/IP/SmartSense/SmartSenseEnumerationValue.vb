@@ -117,14 +117,13 @@ Namespace Configuration.IP.SmartSense
                                 ManualChange = True
                                 HandleEnumerationChange()
                             End If
-                        Case e.Property Is Enumeration
                             Dim enumProp As Global.Braretix.Shared.Properties.GenericProperty(Of SmartSenseEnumerationHolder) = Enumeration
                             If enumProp Is Nothing Then
-                                Exit Sub
+                                Exit Select
                             End If
                             Dim enumHolder As SmartSenseEnumerationHolder = enumProp.Value
                             If enumHolder Is Nothing Then
-                                Exit Sub
+                                Exit Select
                             End If
                             enumHolder.EnumerationName.AddAttribute(New Global.Braretix.Shared.Properties.BindablePropertyAttribute(False))
                     End Select
