@@ -392,13 +392,13 @@ Namespace Configuration.IP.SmartSense
         ''' </summary>
         ''' <param name="groupDefinition"></param>
         Private Function IsGroupDefinitionSelected(ByVal groupDefinition As SmartSenseGroupDefinition) As Boolean
-            ' Only the index is compared, not the type.
+            ' Both the type and the index are compared.
             If groupDefinition Is Nothing Then
                 Return False
             End If
 
-            'Checks for the group definition index.
-            Return Me.ReferenceIndexProperty.Value = groupDefinition.Index
+            'Checks for the group definition type and index.
+            Return Me.IsGroupDefinitionTypeRelevant(groupDefinition) AndAlso Me.ReferenceIndexProperty.Value = groupDefinition.Index
 
         End Function
 
