@@ -267,7 +267,9 @@ Public Class SmartSenseGroupDefinitionManager
     Private Sub OnSmartSenseGroupDefinitionRemoved(ByVal sender As Object, ByVal e As PowerListEventArgs(Of SmartSenseGroupDefinition))
         OnGroupDefinitionRemoved(New SmartSenseGroupDefinitionEventArgs(e.Element))
         e.Element.SetGroupDefinitionManager(Nothing, False)
-        ReleaseGroupDefinition(e.Element.GetType, e.Element.Index)
+        For i As Integer = e.Element.Users.Count - 1 To 0 Step -1
+            e.Element.Users.Remove(e.Element.Users(i))
+        Next
     End Sub
 
 #End Region
