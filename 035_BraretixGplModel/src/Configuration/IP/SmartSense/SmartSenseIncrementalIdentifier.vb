@@ -264,10 +264,10 @@ Namespace Configuration.IP.SmartSense
           '' We try to get an integer increment from the segmented name
           Try
             ' A value too large for Integer, such as "Obj 99999999999", makes CInt throw. It is
-            ' caught, leaving BaseName "Obj" with no index.
+            ' caught, leaving BaseName "Obj 99999999999" with no index.
             index = CInt(indexAsString)
           Catch
-            '' NOP
+            baseName = name
           End Try
         End If
 
