@@ -177,7 +177,7 @@ Namespace Configuration.IP.SmartSense
 
             Dim nodes = doc.SelectNodes($"descendant::Element[@filter]")
             If nodes IsNot Nothing Then
-                For Each node As XmlElement In nodes
+                For Each node As XmlElement In nodes.Cast(Of XmlElement)().ToList()
                     If Not IsNodeSupported(node, supportedFilters) Then
                         node.ParentNode.RemoveChild(node)
                     End If
@@ -188,7 +188,7 @@ Namespace Configuration.IP.SmartSense
             ' visited.
             nodes = doc.SelectNodes($"descendant::Text[@filter]")
             If nodes IsNot Nothing Then
-                For Each node As XmlElement In nodes
+                For Each node As XmlElement In nodes.Cast(Of XmlElement)().ToList()
                     If Not IsNodeSupported(node, supportedFilters) Then
                         node.ParentNode.RemoveChild(node)
                     End If
