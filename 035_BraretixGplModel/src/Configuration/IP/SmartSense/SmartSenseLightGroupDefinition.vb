@@ -469,6 +469,7 @@ Namespace Configuration.IP.SmartSense
         Private Sub RegisterLightGroupValueHolderEventHandlers(group As SmartSenseLightGroup)
             ' Every value later created for the group's light value receives the current
             ' SupportAutoMode setting.
+            RemoveHandler group.LightValue.Value.ValueCreated, AddressOf OnLightValueValueHolderValueCreated
             AddHandler group.LightValue.Value.ValueCreated, AddressOf OnLightValueValueHolderValueCreated
         End Sub
 
