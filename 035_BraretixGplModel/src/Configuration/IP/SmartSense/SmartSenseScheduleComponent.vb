@@ -224,7 +224,7 @@ Namespace Configuration.IP.SmartSense
 
       ' The stored collection replaces the default one only if its type fits the property.
       ' Otherwise the collection created in InitializeProperties stays.
-      If prop.ValueType.IsAssignableFrom(value.GetType()) Then
+      If value IsNot Nothing AndAlso prop.ValueType.IsAssignableFrom(value.GetType()) Then
         prop.FastSetValue(value)
         prop.Save()
       End If
