@@ -263,6 +263,7 @@ Namespace Configuration.IP.SmartSense
       ' The enum provider depends on the manager being present, so it is recomputed on every
       ' manager change, including a change to Nothing.
       Me.UpdateScheduleIndexCustomEnumProviderAttribute()
+      Me.RefreshScheduleXml()
     End Sub
 
     Protected Overridable Function GetUserEntityName() As String
@@ -427,6 +428,7 @@ Namespace Configuration.IP.SmartSense
       Dim resource As BacnetIPScheduleResource = TryCast(e.Resource, BacnetIPScheduleResource)
       If resource IsNot Nothing Then
         If resource.Index = Me.ReferenceIndexProperty.Value Then
+          AddHandler resource.ResourcePropertyChanged, AddressOf Me.OnResourcePropertyChanged
           Me.RefreshScheduleXml()
         End If
       End If
@@ -445,6 +447,7 @@ Namespace Configuration.IP.SmartSense
       Dim resource As BacnetIPScheduleResource = TryCast(e.Resource, BacnetIPScheduleResource)
       If resource IsNot Nothing Then
         If resource.Index = Me.ReferenceIndexProperty.Value Then
+          RemoveHandler resource.ResourcePropertyChanged, AddressOf Me.OnResourcePropertyChanged
           Me.RefreshScheduleXml()
         End If
       End If
