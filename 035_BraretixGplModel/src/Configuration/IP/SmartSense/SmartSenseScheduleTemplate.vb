@@ -132,11 +132,11 @@ Namespace Configuration.IP.SmartSense
     Private Shared Function GetXmlFromFile(ByVal filename As String) As String
       Dim xmlString As String
       Using stream As Stream = File.OpenRead(filename)
-        ' A VB array bound is the upper index, so Length - 1 allocates exactly Length bytes. ASCII
-        ' decoding turns any byte above 127 into '?'.
+        ' A VB array bound is the upper index, so Length - 1 allocates exactly Length bytes. The
+        ' bytes are decoded as UTF-8, and a leading byte-order mark is dropped.
         Dim data(CType((stream.Length - 1), Integer)) As Byte
         stream.Read(data, 0, data.Length)
-        xmlString = Text.Encoding.ASCII.GetString(data)
+        xmlString = Text.Encoding.UTF8.GetString(data).TrimStart(ChrW(&HFEFF))
       End Using
 
       Return xmlString
