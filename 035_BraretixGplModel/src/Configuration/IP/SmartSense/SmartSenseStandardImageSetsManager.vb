@@ -49,8 +49,10 @@ Namespace Configuration.IP.SmartSense
         stream.Read(xmlData, 0, xmlData.Length)
       End Using
 
-      ' ASCII decoding turns any byte above 127 into '?'.
-      Return System.Text.Encoding.ASCII.GetString(xmlData)
+      ' Bytes are decoded as UTF-8, or by the byte-order mark when one is present.
+      Using reader As New StreamReader(New MemoryStream(xmlData), System.Text.Encoding.UTF8, True)
+        Return reader.ReadToEnd()
+      End Using
     End Function
 
     Private Shared Function GetXmlFromResource(ByVal resourceName As String) As String
