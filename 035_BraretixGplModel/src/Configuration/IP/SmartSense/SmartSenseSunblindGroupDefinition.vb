@@ -421,7 +421,6 @@ Namespace Configuration.IP.SmartSense
             Next
 
             RegisterSunblindGroupCollectionHandlers(SunblindGroups.Value)
-            RegisterSunblindGroupsValueHoldersEventHandlers(SunblindGroups.Value)
 
             AssignSunblindGroupsValues()
             AssignGlobalSunblindsValues()
@@ -1328,7 +1327,7 @@ Namespace Configuration.IP.SmartSense
                     Else
                         ' A holder that is no longer reference-managed loses its previous value
                         ' only if that value was the auto value registered for it.
-                        If GetValueHolderAutoValueRegistrationInfosIndex(valueHolder) <> previousValues(valueHolder).Index Then
+                        If previousValues(valueHolder) Is Nothing OrElse GetValueHolderAutoValueRegistrationInfosIndex(valueHolder) <> previousValues(valueHolder).Index Then
                             Continue For
                         End If
 
