@@ -475,7 +475,7 @@ Namespace Configuration.IP.SmartSense
 
                 ' If not, from first value.
                 If valueIndex > DynamicValueMaximumIndex Then
-                    For valueIndex = DynamicValueMinimumIndex To m_NextValueIndex
+                    For valueIndex = DynamicValueMinimumIndex To m_NextValueIndex - 1
                         If Not ValueExists(valueIndex) Then
                             Exit For
                         End If
