@@ -982,16 +982,20 @@ Public Class SmartSenseValueFactory
 		If Not (fixLux OrElse fixMotion) Then Exit Sub
 
 		' Lux leaves index 3 before motion is moved onto it, so the two values never hold index 3
-		' at the same time. Both moves run whenever either check matched.
-		luxValue.ChangeIndex(4)
-		' Changing the index alone leaves the data source reading what it read before, so the
-		' instance is reset as well. The cast throws if the data source is not the internal kind.
-		CType(luxValue.DataSource.Value, SmartSenseValueDataSourceInternal).ObjectInstance.Value = SmartSenseInternalValues.Lux
-		luxValue.Save()
+		' at the same time. Each move runs only when its own check matched.
+		If (fixLux) Then
+			luxValue.ChangeIndex(4)
+			' Changing the index alone leaves the data source reading what it read before, so the
+			' instance is reset as well. The cast throws if the data source is not the internal kind.
+			CType(luxValue.DataSource.Value, SmartSenseValueDataSourceInternal).ObjectInstance.Value = SmartSenseInternalValues.Lux
+			luxValue.Save()
+		End If
 
-		motionValue.ChangeIndex(3)
-		CType(motionValue.DataSource.Value, SmartSenseValueDataSourceInternal).ObjectInstance.Value = SmartSenseInternalValues.Motion
-		motionValue.Save()
+		If (fixMotion) Then
+			motionValue.ChangeIndex(3)
+			CType(motionValue.DataSource.Value, SmartSenseValueDataSourceInternal).ObjectInstance.Value = SmartSenseInternalValues.Motion
+			motionValue.Save()
+		End If
 
 	End Sub
 
