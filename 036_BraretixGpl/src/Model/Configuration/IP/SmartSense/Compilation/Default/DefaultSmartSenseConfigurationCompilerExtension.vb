@@ -910,7 +910,7 @@ Namespace Model.Configuration.IP.SmartSense.Compilation.Default
 
 					' Enumeration keys are compared ignoring case, so a copy of the built-in
 					' enumeration under another key is rejected.
-					If Not String.Equals(enumeration.FullKey, hvacModeBuiltInEnumeration.FullKey, StringComparison.InvariantCultureIgnoreCase) Then
+					If enumeration Is Nothing OrElse Not String.Equals(enumeration.FullKey, hvacModeBuiltInEnumeration.FullKey, StringComparison.InvariantCultureIgnoreCase) Then
 						compilationData.Output.Errors.AddCritical(String.Format("The property '{0}' needs to be set to the built-in '{1}' enumeration to allow the value to be used as {2} by the configuration '{3}'", hvacEnumerationValue.Enumeration.DisplayName, hvacModeBuiltInEnumeration.Name, simpleConfig.HvacModeValue.DisplayName, simpleConfig.Name), hvacEnumerationValue)
 					End If
 
@@ -1003,7 +1003,7 @@ Namespace Model.Configuration.IP.SmartSense.Compilation.Default
 		''' <param name="simpleConfig">The simple module configuration to validate</param>
 		Private Sub ValidateCustomActionsConfigurations(ByVal compilationData As SmartSenseConfigurationCompilationData, ByVal simpleConfig As SmartSenseSimpleConfigurationResource)
 
-			If simpleConfig.ShowCustomActions.Value Then
+			If simpleConfig.GetEffectiveShowCustomActionsValue() Then
 
 				' Every holder in the custom action component is visited. A holder, action value
 				' or enumeration that resolves to Nothing is skipped without an error.
