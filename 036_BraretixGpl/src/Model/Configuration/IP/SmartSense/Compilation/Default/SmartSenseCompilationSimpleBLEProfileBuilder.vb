@@ -471,8 +471,8 @@ Namespace Model.Configuration.IP.SmartSense.Compilation.Default
 
             Dim customActionsCollection As SmartSenseEntityOwnableObjectPropertyContainerCollection(Of SmartSenseEntityCustomActionHolder) = Me.SimpleConfig.CustomActionComponent.Value.CustomActions.Value
 
-            ' Holders whose GetCustomAction returns Nothing are skipped here but still get a
-            ' configuration entry, so this list can be shorter than the configuration list.
+            ' Holders whose GetCustomAction returns Nothing get an entry with status -1 and no tag,
+            ' so this list stays the same length as the configuration list.
             For Each customActionHolder As SmartSenseEntityCustomActionHolder In customActionsCollection
                Dim singleCustomAction As SmartSenseCustomAction = customActionHolder.GetCustomAction()
                If singleCustomAction IsNot Nothing Then
@@ -485,6 +485,10 @@ Namespace Model.Configuration.IP.SmartSense.Compilation.Default
                   singlecustomActionLiveData.CustomActionStatus.ValueTag.Value = If(valueRegisterIndex <> -1, FormatRegisterValueTag(valueRegisterIndex), Nothing)
 
                   customActionsLiveData.CustomActions.Elements.Value.Add(singlecustomActionLiveData)
+               Else
+                  Dim unresolvedCustomActionLiveData As New DefaultSmartSenseBLECustomActionLiveData()
+                  unresolvedCustomActionLiveData.CustomActionStatus.Value.Value = -1
+                  customActionsLiveData.CustomActions.Elements.Value.Add(unresolvedCustomActionLiveData)
                End If
             Next
          End If
