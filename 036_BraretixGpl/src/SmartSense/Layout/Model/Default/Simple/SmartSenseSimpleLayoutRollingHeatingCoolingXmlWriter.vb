@@ -46,7 +46,7 @@ Namespace SmartSense.Layout.Model.Default.Simple
 #Region "Serialization"
 
         Protected Overrides Sub WritePropertyToXmlNode(ByVal prop As ObjectProperty, ByVal node As XmlNode)
-            If prop IsNot Me.ObjectToWrite.Visible OrElse ObjectToWrite.Visible.Value Then
+            If prop Is Me.ObjectToWrite.Visible OrElse ObjectToWrite.Visible.Value Then
                 MyBase.WritePropertyToXmlNode(prop, node)
             End If
         End Sub
