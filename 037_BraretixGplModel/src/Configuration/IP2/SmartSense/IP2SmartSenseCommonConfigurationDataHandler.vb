@@ -34,7 +34,7 @@ Namespace Configuration.IP2.SmartSense
         End Property
 
         Protected Overrides Function GetGfxConfigurationData(deviceData As IResourceConfigurationData) As IResourceConfigurationData
-            Return MyBase.GetGfxConfigurationData(deviceData)
+            Return NormalizeGfxConfigurationData(deviceData)
         End Function
 
         Private Function NormalizeGfxConfigurationData(data As IResourceConfigurationData) As JsonResourceConfigurationData
