@@ -360,8 +360,9 @@ Namespace Configuration.IP2.SmartSense
             inputTypeValues.Add("sensor-humidity")
             inputTypeValues.Add("sensor-co2")
             inputTypeValues.Add("sensor-motion")
+            inputTypeValues.Add("sensor-illuminance")
             ' This yields
-            ' "(?<inputType>sensor-temperature|sensor-humidity|sensor-co2|sensor-motion)".
+            ' "(?<inputType>sensor-temperature|sensor-humidity|sensor-co2|sensor-motion|sensor-illuminance)".
             Return $"(?<inputType>{String.Join("|", inputTypeValues)})"
         End Function
 
