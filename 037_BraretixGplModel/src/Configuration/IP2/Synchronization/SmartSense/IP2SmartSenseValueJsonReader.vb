@@ -170,8 +170,8 @@ Namespace Configuration.IP2.Synchronization.SmartSense
 				Return False
 			End If
 
-			' Matches by prefix on ElementB, not by equality.
-			Return bindingCache.Bindings.Any(Function(b) b.ElementB.Value.StartsWith(valueBindingPath))
+			' Matches ElementB exactly, or as a path with further segments below it.
+			Return bindingCache.Bindings.Any(Function(b) b.ElementB.Value = valueBindingPath OrElse b.ElementB.Value.StartsWith(valueBindingPath & "/"))
 		End Function
 
 		Private Function GetDeviceBinding(valueBindingPath As String) As Binding
@@ -181,7 +181,7 @@ Namespace Configuration.IP2.Synchronization.SmartSense
 			End If
 
 			' When several bindings match, the first one in cache order is used.
-			Return bindingCache.Bindings.FirstOrDefault(Function(b) b.ElementB.Value.StartsWith(valueBindingPath))
+			Return bindingCache.Bindings.FirstOrDefault(Function(b) b.ElementB.Value = valueBindingPath OrElse b.ElementB.Value.StartsWith(valueBindingPath & "/"))
 		End Function
 
 		Private Function GetSmartSenseValueBindingPath(value As SmartSenseValue) As String
