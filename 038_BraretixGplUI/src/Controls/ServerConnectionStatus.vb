@@ -63,7 +63,7 @@ Public Class ServerConnectionStatus
         If Me.m_Application IsNot Nothing AndAlso Me.m_Application.ObjectServer IsNot Nothing Then
             UpdateTextAndImage(Me.m_Application.ObjectServer.IsOpen, Me.m_Application.ObjectServer.ConnectionDisplayName, If(Me.m_Application.ObjectServer.IsOpen, ServerConnected, ServerDisconnected))
         Else
-            UpdateTextAndImage(False, NoServer, ServerDisconnected)
+            UpdateTextAndImage(False, NoServer, NoServerConnected)
         End If
     End Sub
     ''' <summary>
