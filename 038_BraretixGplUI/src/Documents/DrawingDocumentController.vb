@@ -968,7 +968,6 @@ Public Class DrawingDocumentController
         For n As Integer = 0 To 60 'Limite le decalage au 60eme bloc
             Dim sign As Integer = CInt(IIf((n Mod 2) = 0, 1, -1))
             Dim offset As Integer = sign * CInt(Math.Floor(n / 2) * 12)
-            region.Clone()
             Dim newPos As Rectangle = New Rectangle(obj.Left, obj.Top + offset, obj.Width, obj.Bounds.Height)
 
             If (IsContainedInRegion(region, newPos, 12)) Then
