@@ -974,7 +974,6 @@ Namespace Documents
                 sign = CInt(IIf(i Mod 2 = 0, 1, -1))
 
                 Dim increment As Integer = CInt(Math.Floor(i / 2) * 12)
-                Dim copyRegion = availableRegion.Clone()
                 Dim bounds2 = New Rectangle(obj.Left, obj.Top + (sign * increment), obj.Width, obj.Bounds.Height)
                 If (IsContainedInRegion(availableRegion, bounds2, 12)) Then
                     obj.Top = bounds2.Top
