@@ -22,7 +22,7 @@ Namespace Documents
     ''' <summary>
     ''' Accepts either a drawing controller, which supplies its own application, or a bare drawing
     ''' document, which uses the application given to the constructor. With the parameterless
-    ''' constructor that is Nothing, so a bare document gets Nothing back.
+    ''' constructor that is Nothing, so a bare document gets the original value back.
     ''' </summary>
     Public Overrides Function EditValue(context As ITypeDescriptorContext, provider As System.IServiceProvider, value As Object) As Object
 
@@ -51,7 +51,7 @@ Namespace Documents
         Return New Drawing.Size(doc.PageSize.Width, doc.PageSize.Height)
       End If
 
-      Return Nothing
+      Return value
     End Function
 
 
