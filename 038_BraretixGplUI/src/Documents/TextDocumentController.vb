@@ -41,9 +41,11 @@ Namespace Documents
 #Region "Privates methods"
 
     ''' <summary>
-    ''' Does nothing: it neither closes the view nor calls the base Dispose.
+    ''' Closes the view if one is open, then calls the base Dispose.
     ''' </summary>
     Public Overrides Sub Dispose()
+      CloseView()
+      MyBase.Dispose()
     End Sub
 
     Public Overrides Sub Activate()
@@ -70,7 +72,9 @@ Namespace Documents
     End Sub
 
     Public Overrides Sub CloseView()
-      m_View.Close()
+      If m_View IsNot Nothing Then
+        m_View.Close()
+      End If
     End Sub
 
     Private Sub OnTextViewFormClosed(sender As Object, e As EventArgs)
@@ -174,7 +178,9 @@ Namespace Documents
     End Sub
 
     Public Overrides Sub Print(document As System.Drawing.Printing.PrintDocument)
-      m_View.Print(document)
+      If m_View IsNot Nothing Then
+        m_View.Print(document)
+      End If
     End Sub
 
     Public Overrides Sub ShowHelpOnSelectedObject()
