@@ -265,8 +265,6 @@ Namespace Documents.Views
                             My.Settings.UpdateOutgoingTagName Then
                             m_DocumentController.GenerateOutgoingTagNameFromBlock(lkArgs.OutputPort, lkArgs.InputPort, undoCommand)
                         End If
-
-                        Me.DocumentController.AddUndoCommand(undoCommand)
                     End If
                 Next
                 Me.DocumentController.AddUndoCommand(undoCommand)
