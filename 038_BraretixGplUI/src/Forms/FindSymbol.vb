@@ -114,7 +114,7 @@ Public Class FindSymbol
                 ' Workaround for weird layout bug that happens only in Win7 when changing the value of "Until Braretix.Win.ToolStripManager.ShowAllAcceleratorKeys" while 
                 ' loading a project (with Window Maximized before stopping the debugger).   Suspending the layout when changing visible/enabled properties resolves
                 ' this (very visual) problem ...
-                If Environment.OSVersion.Version.Major >= 6 AndAlso Environment.OSVersion.Version.Minor >= 2 Then
+                If Environment.OSVersion.Version.Major > 6 OrElse (Environment.OSVersion.Version.Major = 6 AndAlso Environment.OSVersion.Version.Minor >= 2) Then
                     ' Call only if running Win8 or higher ...
                     Win.Controls.LayoutLogic.SuspendLayout(Me)
                     suspended = True
@@ -323,10 +323,10 @@ Public Class FindSymbol
         btnFindAll.Text = "&Find All"
 
         btnFindAll.Enabled = True
-        ' These buttons are re-enabled without checking whether the search text is empty.
-        btnFindNext.Enabled = Not chkSearchInResourceProperties.Checked AndAlso Not chkSearchInResourceType.Checked
-        btnReplaceNext.Enabled = Not chkSearchInResourceProperties.Checked AndAlso Not chkSearchInResourceType.Checked
-        btnReplaceAll.Enabled = True
+        ' These buttons are re-enabled only when the search text is not empty.
+        btnFindNext.Enabled = Not String.IsNullOrEmpty(cboSearchText.Text) AndAlso Not chkSearchInResourceProperties.Checked AndAlso Not chkSearchInResourceType.Checked
+        btnReplaceNext.Enabled = Not String.IsNullOrEmpty(cboSearchText.Text) AndAlso Not chkSearchInResourceProperties.Checked AndAlso Not chkSearchInResourceType.Checked
+        btnReplaceAll.Enabled = Not String.IsNullOrEmpty(cboSearchText.Text)
         prgSearchProgress.Visible = False
     End Sub
 #End Region
