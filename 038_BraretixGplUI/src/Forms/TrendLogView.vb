@@ -76,7 +76,7 @@ Public Class TrendLogView
 
         Else
 
-          existingSeries.DisplayName = inputPort.Name
+          existingSeries.DisplayName = inputPort.DisplayName
 
         End If
 
@@ -124,7 +124,7 @@ Public Class TrendLogView
 
         Else
 
-          existingSeries.DisplayName = inputPort.Name
+          existingSeries.DisplayName = inputPort.DisplayName
 
         End If
 
@@ -282,23 +282,27 @@ Public Class TrendLogView
 
   Private Sub NumericLogPoint_LiveValueChanged(ByVal sender As Object, ByVal e As LiveTrendLogValueReceivedEventArgs)
 
-    If Not Loaded OrElse m_LiveTrendLogBlock Is Nothing OrElse Manual Then
-      Exit Sub
-    End If
+    SyncLock m_CloseRequestLockObject
 
-    For index = 0 To m_LiveTrendLogBlock.InputPorts.Count - 1
-      Dim inputPort As Port = CType(m_LiveTrendLogBlock.InputPorts(index), Port)
-      Dim TypeIndex As Integer = GetValueType(inputPort.Name)
-
-      If TypeIndex <> -1 Then
-        Dim targetSeries As NumericSeries = DirectCast(TrendLogManager.Series.ItemByIndex(TypeIndex), NumericSeries)
-        ' All series share the event's single X value.
-        Dim logPoint As New NumericLogPoint(CSng(e.XValue), CSng(e.YValues(TypeIndex)))
-
-        targetSeries.Add(logPoint)
+      If Not Loaded OrElse m_LiveTrendLogBlock Is Nothing OrElse Manual Then
+        Exit Sub
       End If
 
-    Next index
+      For index = 0 To m_LiveTrendLogBlock.InputPorts.Count - 1
+        Dim inputPort As Port = CType(m_LiveTrendLogBlock.InputPorts(index), Port)
+        Dim TypeIndex As Integer = GetValueType(inputPort.Name)
+
+        If TypeIndex <> -1 Then
+          Dim targetSeries As NumericSeries = DirectCast(TrendLogManager.Series.ItemByIndex(TypeIndex), NumericSeries)
+          ' All series share the event's single X value.
+          Dim logPoint As New NumericLogPoint(CSng(e.XValue), CSng(e.YValues(TypeIndex)))
+
+          targetSeries.Add(logPoint)
+        End If
+
+      Next index
+
+    End SyncLock
 
   End Sub
 
