@@ -296,7 +296,7 @@ Partial Public Class GplApplication
 
     ' The current state is pushed at once so commands reflect the new server without waiting for
     ' its first state change.
-    OnServerConnectionStateChanged(New ConnectionStateChangedEventArgs(ObjectServer.IsOpen, ObjectServer))
+    OnServerConnectionStateChanged(New ConnectionStateChangedEventArgs(ObjectServer IsNot Nothing AndAlso ObjectServer.IsOpen, ObjectServer))
 
     ' A device from the connection context is connected before the check below. The device prompt
     ' only appears when no platform results from it.
