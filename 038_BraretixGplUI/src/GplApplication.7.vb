@@ -101,19 +101,21 @@ Partial Public Class GplApplication
 
 	Public Sub ZoomToFitSelection()
 		If Not TypeOf m_ProjectManager.ActiveDocument.View Is Views.IDrawingDocumentView Then Return
-		' Zero means "not yet set" for leftMost and topMost. rightMost and bottomMost start at
-		' zero and can only grow. An empty selection leaves a zero-sized rectangle at the
-		' origin.
+		' leftMost and topMost are taken from the first shape and then can only shrink.
+		' rightMost and bottomMost start at zero and can only grow. An empty selection leaves
+		' a zero-sized rectangle at the origin.
+		Dim firstShape As Boolean = True
 		Dim leftMost As Integer = 0
 		Dim topMost As Integer = 0
 		Dim rightMost As Integer = 0
 		Dim bottomMost As Integer = 0
 		Dim rect As Rectangle
 		For Each s As Shapes.IGraphicalObject In CType(m_ProjectManager.ActiveDocument, DrawingDocumentController).SelectedShapes
-			If (s.Bounds.Left < leftMost) Or leftMost = 0 Then leftMost = s.Bounds.Left
+			If (s.Bounds.Left < leftMost) Or firstShape Then leftMost = s.Bounds.Left
 			If s.Bounds.Right > rightMost Then rightMost = s.Bounds.Right
-			If (s.Bounds.Top < topMost) Or topMost = 0 Then topMost = s.Bounds.Top
+			If (s.Bounds.Top < topMost) Or firstShape Then topMost = s.Bounds.Top
 			If s.Bounds.Bottom > bottomMost Then bottomMost = s.Bounds.Bottom
+			firstShape = False
 		Next
 		rect = New Rectangle(leftMost, topMost, rightMost - leftMost, bottomMost - topMost)
 
@@ -581,6 +583,7 @@ Partial Public Class GplApplication
 			Return retVal
 		Catch ex As IncompatibleProjectVersionException
 			ManageIncompatibleVersionException(ex)
+			Return False
 		Catch ex As Exception
 			' Any other load failure drops the file from the MRU list, so a missing or
 			' unreadable entry does not stay offered.
