@@ -318,8 +318,8 @@ Partial Public Class GplApplication
             If controller.Locked Then
                 tab.Settings.TabAppearance.Image = GetResourceImage("Lock")
                 If CustomizablePropertyManager.Exists(tab.Form.GetType, "SelectedLockImage") Then
-                    tab.Settings.HotTrackTabAppearance.Image = CustomizablePropertyManager.GetPropertyValue(Me.GetType, "SelectedLockImage")
-                    tab.Settings.SelectedTabAppearance.Image = CustomizablePropertyManager.GetPropertyValue(Me.GetType, "SelectedLockImage")
+                    tab.Settings.HotTrackTabAppearance.Image = CustomizablePropertyManager.GetPropertyValue(tab.Form.GetType, "SelectedLockImage")
+                    tab.Settings.SelectedTabAppearance.Image = CustomizablePropertyManager.GetPropertyValue(tab.Form.GetType, "SelectedLockImage")
                 End If
             Else
                 tab.Settings.TabAppearance.Image = If(CustomizablePropertyManager.Exists(tab.Form.GetType, "Image"), CustomizablePropertyManager.GetPropertyValue(tab.Form.GetType, "Image"), Nothing)
