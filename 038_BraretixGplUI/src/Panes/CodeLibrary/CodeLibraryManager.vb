@@ -1446,7 +1446,7 @@ Public Class CodeLibraryManager
 
    Public Sub UpdateImages()
       If CustomizablePropertyManager.Exists(Me.GetType, "DeleteGray") Then
-         Me.m_SearchTextBox.ButtonsRight(0).Appearance.Image = CustomizablePropertyManager.GetPropertyValue(GetType(ToolboxManager), "DeleteGray")
+         Me.m_SearchTextBox.ButtonsRight(0).Appearance.Image = CustomizablePropertyManager.GetPropertyValue(Me.GetType, "DeleteGray")
       End If
 
    End Sub
