@@ -452,12 +452,12 @@ Namespace Panes
                 End If
 
                 ' Load the shapes in the document
-                If Me.m_DisplayMode = ProjectExplorerDisplayMode.ShowAll AndAlso TypeOf document Is IDrawingDocument Then
+                If Me.m_DisplayShapes AndAlso Me.m_DisplayMode = ProjectExplorerDisplayMode.ShowAll AndAlso TypeOf document Is IDrawingDocument Then
                     AddHandler DirectCast(document, IDrawingDocument).ShapeAdded, AddressOf OnDrawingDocumentShapeAdded
                     AddHandler DirectCast(document, IDrawingDocument).ShapeRemoved, AddressOf OnDrawingDocumentShapeRemoved
                     RefreshUnloadedNodeExpansionIndicator(aDocumentNode)
 
-                ElseIf Me.m_DisplayMode = ProjectExplorerDisplayMode.ShowCustomBlockOnly AndAlso TypeOf document Is IDrawingDocument _
+                ElseIf Me.m_DisplayShapes AndAlso Me.m_DisplayMode = ProjectExplorerDisplayMode.ShowCustomBlockOnly AndAlso TypeOf document Is IDrawingDocument _
                     AndAlso ContainsCompositeBlocks(CType(document, IDrawingDocument)) Then
                     AddHandler DirectCast(document, IDrawingDocument).ShapeAdded, AddressOf OnDrawingDocumentShapeAdded
                     AddHandler DirectCast(document, IDrawingDocument).ShapeRemoved, AddressOf OnDrawingDocumentShapeRemoved
@@ -979,6 +979,9 @@ Namespace Panes
             If IsObjectValidForMove(dropNode.Tag) Then
                 e.Effect = DragDropEffects.Move
                 m_DrawFilter.SetDropHighlightNode(dropNode, clientPoint)
+            Else
+                e.Effect = DragDropEffects.None
+                m_DrawFilter.ClearDropHighlight()
             End If
         End Sub
 
@@ -1082,6 +1085,11 @@ Namespace Panes
         Protected Overrides Sub Dispose(ByVal disposing As Boolean)
             If Not Me.m_disposed Then
                 If disposing Then
+                    ' Removing the nodes unhooks the model handlers attached to them.
+                    For it As Integer = Nodes.Count - 1 To 0 Step -1
+                        RemoveNode(Nodes(it))
+                    Next
+
                     ' Clearing a WithEvents field detaches its Handles-clause handlers, so the
                     ' project manager, project, application and draw filter stop calling into a
                     ' disposed control.
