@@ -341,11 +341,14 @@ Namespace Panes
 
             'Dispose any previously created link label
             For i = actionsPane.Controls.Count - 1 To 0 Step -1
+                Dim labelFont As Font = Nothing
                 If TypeOf actionsPane.Controls(i) Is LinkLabel Then
                     RemoveHandler DirectCast(actionsPane.Controls(i), LinkLabel).LinkClicked, AddressOf OnLinkLabelClicked
+                    labelFont = actionsPane.Controls(i).Font
                 End If
 
                 actionsPane.Controls(i).Dispose()
+                If labelFont IsNot Nothing Then labelFont.Dispose()
             Next
 
             Dim actions As List(Of ObjectActionInfo) = ObjectActionManager.GetActionsForObject(forObject)
@@ -410,6 +413,9 @@ Namespace Panes
                             actionsPane.Controls.Remove(lnkLabel)
                             currentYPosition -= lnkLabel.Height
                             RemoveHandler lnkLabel.LinkClicked, AddressOf OnLinkLabelClicked
+                            Dim removedFont As Font = lnkLabel.Font
+                            lnkLabel.Dispose()
+                            removedFont.Dispose()
                         End If
                     End If
                     isTopLevel = False
@@ -506,7 +512,7 @@ Namespace Panes
         ''' </summary>
         Private Sub OnProjectComponentChanged(ByVal sender As Object, ByVal e As ComponentChangedEventArgs)
             If Not m_CurrentlyInUndoOperation Then
-                If Array.IndexOf(Me.SelectedObjects, e.Component) <> -1 Then
+                If Me.SelectedObjects IsNot Nothing AndAlso Array.IndexOf(Me.SelectedObjects, e.Component) <> -1 Then
                     If m_CurrentUndoCommand Is Nothing Then
                         m_CurrentUndoCommand = New Commands.CompositeCommand()
                     End If
@@ -598,7 +604,7 @@ Namespace Panes
         ''' the batch the timer later closes.
         ''' </summary>
         Private Sub OnProjectComponentChanging(ByVal sender As Object, ByVal e As ComponentChangingEventArgs)
-            If Array.IndexOf(Me.SelectedObjects, e.Component) <> -1 AndAlso (Not m_BatchCommandTimer.Enabled) Then
+            If Me.SelectedObjects IsNot Nothing AndAlso Array.IndexOf(Me.SelectedObjects, e.Component) <> -1 AndAlso (Not m_BatchCommandTimer.Enabled) Then
                 'Start broadcasting
                 m_BatchCommandTimer.SynchronizingObject = Me
                 m_BatchCommandTimer.Interval = 100
@@ -678,7 +684,7 @@ Namespace Panes
             actionsPane.Enabled = enableActions
 
             ' The action list is rebuilt for a single selection.
-            If Me.SelectedObjects.Length = 1 Then
+            If Me.SelectedObjects IsNot Nothing AndAlso Me.SelectedObjects.Length = 1 Then
                 LoadCommands(Me.SelectedObject)
             End If
         End Sub
