@@ -160,6 +160,8 @@ Namespace Panes
         End If
 
         matchCount += 1
+        path = String.Empty
+        description = String.Empty
         Dim name As String
         If TypeOf res Is IGraphicalObject Then
           name = DirectCast(res, IGraphicalObject).Name
@@ -316,7 +318,11 @@ Namespace Panes
         Else
           ' here, we MUST load the object once again from the model, because it may not 
           ' have been available at the beginning (in workspace projects)
-          Dim sh As Shape = DirectCast(obj, Shape)
+          Dim sh As Shape = TryCast(obj, Shape)
+          If sh Is Nothing Then
+            ' A port that is not a shape is shown through its block.
+            sh = DirectCast(DirectCast(obj, Model.Shapes.Blocks.IPort).Block, Shape)
+          End If
           ' Objects from another project are not shown, and False makes a double-click remove
           ' their node.
           If sh.Project Is m_Application.ProjectManager.Project Then
