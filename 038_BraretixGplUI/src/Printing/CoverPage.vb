@@ -59,7 +59,9 @@ Namespace Printing
                 ' The path is stored even when the file is missing or unreadable; then the
                 ' previously loaded image, if any, stays in use.
                 If System.IO.File.Exists(value) AndAlso IsValidImage(value) Then
+                    Dim oldImage As Image = m_Image
                     m_Image = Braretix.Shared.Tools.ImageTools.GetBitmapFromFile(m_ImageFilePath, imageWidth, imageHeight)
+                    If oldImage IsNot Nothing Then oldImage.Dispose()
                 End If
 
             End Set
@@ -155,6 +157,7 @@ Namespace Printing
                 ' Centred horizontally, 5 units below the top edge.
                 Dim location As New Point(CInt(printableBounds.Left + ((printableBounds.Width - scaledImage.Width) / 2)), printableBounds.Top + 5)
                 e.Graphics.DrawImage(scaledImage, location)
+                scaledImage.Dispose()
             End If
 
             If Not String.IsNullOrEmpty(m_Title) Then
@@ -199,6 +202,7 @@ Namespace Printing
             PrintString(e, font, New Point(printableBounds.Left, printableBounds.Bottom - 50), CInt(e.Graphics.MeasureString(Cre_Date_value & Me.m_CreationDate, font).Width + 1), CInt(e.Graphics.MeasureString(Cre_Date_value & Me.m_CreationDate, font).Height + 1), strFormat, Cre_Date_value & Me.m_CreationDate)
             Dim las_Mod_Date_value As String = "Last modified date : "
             PrintString(e, font, New Point(printableBounds.Left, printableBounds.Bottom - 20), CInt(e.Graphics.MeasureString(las_Mod_Date_value & Me.m_LastModifiedDate, font).Width + 1), CInt(e.Graphics.MeasureString(las_Mod_Date_value & Me.m_LastModifiedDate, font).Height + 1), strFormat, las_Mod_Date_value & Me.m_LastModifiedDate)
+            font.Dispose()
         End Sub
 
         Private Sub m_PrintDocument_EndPrint(ByVal sender As Object, ByVal e As System.Drawing.Printing.PrintEventArgs) Handles m_PrintDocument.EndPrint
