@@ -72,8 +72,8 @@ Namespace Printing
                 If Not m_Args.Cancel Then
                     m_DocIndex += 1
                     If m_DocIndex < m_Documents.Count Then
-                        e.HasMorePages = True
                         CallMethod(m_Documents(m_DocIndex), "OnBeginPrint", m_Args)
+                        e.HasMorePages = Not m_Args.Cancel
                     End If
                 End If
             End If
