@@ -265,7 +265,7 @@ Public Class PrintProjectDialog
                 Return True
             End If
             If node.Nodes.Count > 0 Then
-                result = IsAnyNodeChecked(node.Nodes)
+                result = result OrElse IsAnyNodeChecked(node.Nodes)
             End If
         Next
 
