@@ -59,7 +59,7 @@ Public Class QuickReportConfiguration
             ' four parts throws.
             Dim margins() As String = My.Settings.ReportMargins.Split("|"c)
             Dim pagesetupMergins As New System.Drawing.Printing.Margins(Integer.Parse(margins(0)), Integer.Parse(margins(1)), Integer.Parse(margins(2)), Integer.Parse(margins(3)))
-            m_Report.PrintDocument.PrinterSettings.DefaultPageSettings.Margins = pagesetupMergins
+            m_Report.PrintDocument.DefaultPageSettings.Margins = pagesetupMergins
         End If
     End Sub
 
