@@ -129,9 +129,9 @@ Public Class ReportConfiguration
     m_Report.PrintPageNumbers = chkPrintPageNumbers.Checked
     m_Report.PrintDate = chkPrintDate.Checked
     m_Report.PrintTitle = IIf(chkPrintTitle.Checked, txtTitle.Text, String.Empty)
-    ' This needs m_Project.DevicePlatform.Device. The Print, Preview and Page Setup handlers check
-    ' DevicePlatform first.
-    m_Report.PrintDeviceName = IIf(chkPrintDeviceName.Checked, m_Project.DevicePlatform.Device.Path, String.Empty)
+    ' When the device name is printed, this needs m_Project.DevicePlatform.Device. The Print, Preview
+    ' and Page Setup handlers check DevicePlatform first.
+    m_Report.PrintDeviceName = If(chkPrintDeviceName.Checked, m_Project.DevicePlatform.Device.Path, String.Empty)
     m_Report.PrintMargins = False
     m_Report.PrintProjectProperties = chkPrintProjectProperties.Checked
   End Sub
@@ -261,7 +261,7 @@ Public Class ReportConfiguration
 
       Dim _margins As New System.Drawing.Printing.Margins(Int32.Parse(margins(0)), Int32.Parse(margins(1)), Int32.Parse(margins(2)), Int32.Parse(margins(3)))
 
-      m_Report.PrintDocument.PrinterSettings.DefaultPageSettings.Margins = _margins
+      m_Report.PrintDocument.DefaultPageSettings.Margins = _margins
     End If
   End Sub
 
@@ -291,19 +291,19 @@ Public Class ReportConfiguration
   End Sub
 
   Private Sub SaveMargins()
-    If m_Report.PrintDocument.PrinterSettings.DefaultPageSettings.Margins Is Nothing Then
+    If m_Report.PrintDocument.DefaultPageSettings.Margins Is Nothing Then
       My.Settings.ReportMargins = String.Empty
     End If
 
     Dim margins As New Text.StringBuilder
     ' The parts are written in the same order that LoadMargins reads them.
-    margins.Append(m_Report.PrintDocument.PrinterSettings.DefaultPageSettings.Margins.Left)
+    margins.Append(m_Report.PrintDocument.DefaultPageSettings.Margins.Left)
     margins.Append("|")
-    margins.Append(m_Report.PrintDocument.PrinterSettings.DefaultPageSettings.Margins.Right)
+    margins.Append(m_Report.PrintDocument.DefaultPageSettings.Margins.Right)
     margins.Append("|")
-    margins.Append(m_Report.PrintDocument.PrinterSettings.DefaultPageSettings.Margins.Top)
+    margins.Append(m_Report.PrintDocument.DefaultPageSettings.Margins.Top)
     margins.Append("|")
-    margins.Append(m_Report.PrintDocument.PrinterSettings.DefaultPageSettings.Margins.Bottom)
+    margins.Append(m_Report.PrintDocument.DefaultPageSettings.Margins.Bottom)
 
     My.Settings.ReportMargins = margins.ToString
   End Sub
@@ -383,6 +383,10 @@ Public Class ReportConfiguration
   End Sub
 
   Private Sub btnSaveOptions_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnSaveOptions.Click
+    If optAutoAdjust.Checked AndAlso Not ValidateMaxSize() Then
+      Exit Sub
+    End If
+
     SetReportOptions()
     SetTableOptions()
 
