@@ -186,6 +186,8 @@ Public Class SubreportDataGridViewTable
     Private m_ColumnWidthFromGrid As Boolean
     Private m_MaxColumnWidth As Integer
     Private m_NextRowIndex As Integer
+    Private m_TitlePrinted As Boolean
+    Private m_DeferredRow As Integer = -1
     Private m_TestText As String = "ABCyqp$^()\>"
     Private m_WrapStringFormat As New StringFormat()
     Private m_NoWrapStringFormat As New StringFormat()
@@ -289,6 +291,8 @@ Public Class SubreportDataGridViewTable
     ''' </summary>
     Public Overrides Sub Initailize()
         m_NextRowIndex = 0
+        m_TitlePrinted = False
+        m_DeferredRow = -1
         Me.Location = New Point(0, 0)
     End Sub
 
@@ -336,12 +340,14 @@ Public Class SubreportDataGridViewTable
             PrintMarginBounds(e)
         End If
 
-        ' The title prints only while m_NextRowIndex is 0, so only on the first page of this
-        ' table. The header also prints there, and on later pages only when TableHeaderOnNewPage
+        ' The title prints only once per run, on the first page of this table with room for it.
+        ' The header prints while m_NextRowIndex is 0, and on later pages only when TableHeaderOnNewPage
         ' is set. A False return means the page is full and e.HasMorePages is already set.
-        If (m_NextRowIndex = 0 AndAlso Not Me.PrintString(Title, Me.Font.Size + 1, FontStyle.Bold, 2, e)) Then
+        If (Not m_TitlePrinted AndAlso Not Me.PrintString(Title, Me.Font.Size + 1, FontStyle.Bold, 2, e)) Then
             Return False
-        ElseIf ((m_NextRowIndex = 0 Or (m_NextRowIndex > 0 And Me.m_TableHeaderOnNewPage)) AndAlso Not Me.PrintTableHeader(e)) Then
+        End If
+        m_TitlePrinted = True
+        If ((m_NextRowIndex = 0 Or (m_NextRowIndex > 0 And Me.m_TableHeaderOnNewPage)) AndAlso Not Me.PrintTableHeader(e)) Then
             Return False
         End If
 
@@ -611,17 +617,19 @@ Public Class SubreportDataGridViewTable
     End Function
 
     ''' <summary>
-    ''' When the row does not fit, nothing is drawn, m_NextRowIndex stays on this row, and the next
-    ''' Print call starts with it. Only a row that is drawn moves m_NextRowIndex on.
+    ''' When the row first does not fit, nothing is drawn, m_NextRowIndex stays on this row, and the next
+    ''' Print call starts with it. If it again does not fit there, it is drawn cut to the space left.
+    ''' Only a row that is drawn moves m_NextRowIndex on.
     ''' </summary>
     Private Function PrintRow(ByVal row As Integer, ByVal e As Drawing.Printing.PrintPageEventArgs) As Boolean
         Dim BoundingRectangle As Rectangle
-        If Me.Top + Me.m_RowHeights(row) > Me.PrintableArea.Bottom Then
+        If Me.Top + Me.m_RowHeights(row) > Me.PrintableArea.Bottom AndAlso Me.m_DeferredRow <> row Then
+            Me.m_DeferredRow = row
             e.HasMorePages = True
             Return False
         End If
         Me.Left = Me.PrintableArea.Left
-        BoundingRectangle.Height = Me.m_RowHeights(row)
+        BoundingRectangle.Height = Math.Min(Me.m_RowHeights(row), Me.PrintableArea.Bottom - Me.Top)
         Try
             Dim cell As DataGridViewCell
             For col As Integer = 0 To Me.m_Table.Columns.Count - 1
