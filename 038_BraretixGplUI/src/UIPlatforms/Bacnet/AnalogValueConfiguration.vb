@@ -27,13 +27,14 @@ Partial Public Class AnalogValueConfiguration
         If Not Me.Application.DevicePlatform.SupportsRequirement("Alarms") OrElse Not analogValueResource.HasPriorityTable() Then
             Dim alarmTab As TabPage = Me.tabAnalogValue.TabPages("tabpAlarms")
             If Not alarmTab Is Nothing Then
-                For Each ctrl As Control In alarmTab.Controls
+                For i As Integer = alarmTab.Controls.Count - 1 To 0 Step -1
                     ' Removing the page from the tab control does not dispose its child controls,
                     ' so they are disposed here first.
-                    ctrl.Dispose()
-                Next ctrl
+                    alarmTab.Controls(i).Dispose()
+                Next i
                 alarmTab.Controls.Clear()
                 Me.tabAnalogValue.TabPages.RemoveByKey("tabpAlarms")
+                alarmTab.Dispose()
             End If
         Else
             Me.ObjectPanel1.ObjectToBind = analogValueResource
