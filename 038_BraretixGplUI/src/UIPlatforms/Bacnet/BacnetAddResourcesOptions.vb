@@ -135,9 +135,9 @@ Public Class BacnetAddResourcesOptions
     Public ReadOnly Property MaximumNumberOfResource As Integer
       Get
         ' This is the inclusive count of start numbers. For example, 17..128 gives 112. The result
-        ' is 0 unless the maximum exceeds the minimum.
+        ' is 0 when the maximum is below the minimum.
         Dim maximumNumberOfItem As Integer = 0
-        If m_MaxStartNumber > m_MinStartNumber Then
+        If m_MaxStartNumber >= m_MinStartNumber Then
           maximumNumberOfItem = (1 + (m_MaxStartNumber - m_MinStartNumber))
         End If
         Return maximumNumberOfItem
