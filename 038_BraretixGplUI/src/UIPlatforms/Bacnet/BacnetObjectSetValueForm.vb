@@ -303,7 +303,7 @@ Public Class BacnetObjectSetValueForm
         Dim bacnetService As IBacnetService = m_Application.DevicePlatform.Device.GetService(Of IBacnetService)
         Dim objectIdentifier As ObjectIdentifier = m_ResourceToEdit.GetObjectIdentifier()
         Dim binaryValue As BinaryPV = bacnetService.ReadObjectProperty(objectIdentifier, PropertyIdentifier.PresentValue, m_Parameters.BinaryValue.ValueType)
-        Dim isOutOfService As Boolean = bacnetService.ReadObjectProperty(objectIdentifier, PropertyIdentifier.OutOfService, m_Parameters.BinaryValue.ValueType)
+        Dim isOutOfService As Boolean = bacnetService.ReadObjectProperty(objectIdentifier, PropertyIdentifier.OutOfService, GetType(Boolean))
         m_Parameters.BinaryValue.Value = CInt(binaryValue)
         m_Parameters.BinaryValue.Save()
         m_Parameters.OutOfService.Value = isOutOfService
@@ -317,7 +317,7 @@ Public Class BacnetObjectSetValueForm
         Dim bacnetService As IBacnetService = m_Application.DevicePlatform.Device.GetService(Of IBacnetService)
         Dim objectIdentifier As ObjectIdentifier = m_ResourceToEdit.GetObjectIdentifier()
         Dim analogValue As Single = bacnetService.ReadObjectProperty(objectIdentifier, PropertyIdentifier.PresentValue, m_Parameters.AnalogValue.ValueType)
-        Dim isOutOfService As Boolean = bacnetService.ReadObjectProperty(objectIdentifier, PropertyIdentifier.OutOfService, m_Parameters.AnalogValue.ValueType)
+        Dim isOutOfService As Boolean = bacnetService.ReadObjectProperty(objectIdentifier, PropertyIdentifier.OutOfService, GetType(Boolean))
 
         ' save low level info
         m_Parameters.AnalogValue.Value = analogValue
@@ -334,7 +334,7 @@ Public Class BacnetObjectSetValueForm
         Dim bacnetService As IBacnetService = m_Application.DevicePlatform.Device.GetService(Of IBacnetService)
         Dim objectIdentifier As ObjectIdentifier = m_ResourceToEdit.GetObjectIdentifier()
         Dim multistateValue As BinaryPV = bacnetService.ReadObjectProperty(objectIdentifier, PropertyIdentifier.PresentValue, m_Parameters.MultiStateValue.ValueType)
-        Dim isOutOfService As Boolean = bacnetService.ReadObjectProperty(objectIdentifier, PropertyIdentifier.OutOfService, m_Parameters.MultiStateValue.ValueType)
+        Dim isOutOfService As Boolean = bacnetService.ReadObjectProperty(objectIdentifier, PropertyIdentifier.OutOfService, GetType(Boolean))
 
         ' save low level info
         m_Parameters.MultiStateValue.Value = CInt(multistateValue)
