@@ -184,6 +184,11 @@ Namespace UIPlatforms.Bacnet
             AddHandler resourceManager.ResourceAdded, AddressOf OnAResourceAdded
         End Sub
 
+        Public Overrides Sub Dispose()
+            MyBase.Dispose()
+            RemoveHandler Me.ResourceManager.ResourceAdded, AddressOf OnAResourceAdded
+        End Sub
+
         Private Sub OnAResourceAdded(sender As Object, e As ResourceEventArgs)
             For Each type As Type In ExtraObjectType
                 ' This is an exact type match, so subclasses of a registered extra type are not

@@ -88,7 +88,7 @@ Namespace UIPlatforms.Common.Configuration.ObjectTree
          End If
       End Sub
 
-      Public Sub Dispose() Implements IDisposable.Dispose
+      Public Overridable Sub Dispose() Implements IDisposable.Dispose
          RemoveHandler Me.ResourceManager.ResourceAdded, AddressOf OnResourceAdded
       End Sub
 
