@@ -25,8 +25,8 @@ Public Partial Class BinaryValueConfiguration
             Dim tmpTabPage As TabPage = tabBinaryValue.TabPages("tabpAlarms")
             If Not tmpTabPage Is Nothing Then
                 ' Controls.Clear only detaches controls, so they are disposed here first.
-                For Each ctrl As Control In tmpTabPage.Controls
-                    ctrl.Dispose()
+                For i As Integer = tmpTabPage.Controls.Count - 1 To 0 Step -1
+                    tmpTabPage.Controls(i).Dispose()
                 Next
                 tmpTabPage.Controls.Clear()
                 tabBinaryValue.TabPages.RemoveByKey("tabpAlarms")
