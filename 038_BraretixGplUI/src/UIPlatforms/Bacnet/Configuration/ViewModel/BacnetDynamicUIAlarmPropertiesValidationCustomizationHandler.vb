@@ -138,10 +138,11 @@ Namespace UIPlatforms.Bacnet.Configuration.ViewModel
 		''' </summary>
 		''' <param name="alarm"></param>
 		Private Sub CheckErrors(alarm As BacnetAnalogAlarmViewModel)
-			' When the alarm is disabled, existing custom errors are neither set nor cleared.
+			Dim highLimitPropertyEditor As PropertyEditor = ObjectBindingHelper.FindPropertyEditorControl(DynamicUIControl, alarm.HighLimit)
+			Dim lowLimitPropertyEditor As PropertyEditor = ObjectBindingHelper.FindPropertyEditorControl(DynamicUIControl, alarm.LowLimit)
+
+			' When the alarm is disabled, only this handler's own errors are cleared.
 			If alarm.Enabled.Value Then
-				Dim highLimitPropertyEditor As PropertyEditor = ObjectBindingHelper.FindPropertyEditorControl(DynamicUIControl, alarm.HighLimit)
-				Dim lowLimitPropertyEditor As PropertyEditor = ObjectBindingHelper.FindPropertyEditorControl(DynamicUIControl, alarm.LowLimit)
 
 				' Nothing is checked unless both limit editors are currently found in the control.
 				If highLimitPropertyEditor IsNot Nothing AndAlso lowLimitPropertyEditor IsNot Nothing Then
@@ -180,10 +181,28 @@ Namespace UIPlatforms.Bacnet.Configuration.ViewModel
 						Case alarm.LimitEnable.Value.HighLimit.Value
 							' Keeps the current custom error while an external error is present.
 							highLimitPropertyEditor.CustomError = If(IsInExternalError(highLimitError), highLimitPropertyEditor.CustomError, If(Single.IsNaN(alarm.HighLimit.Value), NanErrorDescription, String.Empty))
+							ClearOwnError(lowLimitPropertyEditor)
 						Case alarm.LimitEnable.Value.LowLimit.Value
 							lowLimitPropertyEditor.CustomError = If(IsInExternalError(lowLimitError), lowLimitPropertyEditor.CustomError, If(Single.IsNaN(alarm.LowLimit.Value), NanErrorDescription, String.Empty))
+							ClearOwnError(highLimitPropertyEditor)
+						Case Else
+							ClearOwnError(highLimitPropertyEditor)
+							ClearOwnError(lowLimitPropertyEditor)
 					End Select
 				End If
+			Else
+				ClearOwnError(highLimitPropertyEditor)
+				ClearOwnError(lowLimitPropertyEditor)
+			End If
+		End Sub
+
+		''' <summary>
+		''' Clears the custom error of the editor if it holds one of this handler's messages
+		''' </summary>
+		''' <param name="editor"></param>
+		Private Sub ClearOwnError(editor As PropertyEditor)
+			If editor IsNot Nothing AndAlso (editor.CustomError = NanErrorDescription OrElse editor.CustomError = LogicaErrorDescription) Then
+				editor.CustomError = String.Empty
 			End If
 		End Sub
 
