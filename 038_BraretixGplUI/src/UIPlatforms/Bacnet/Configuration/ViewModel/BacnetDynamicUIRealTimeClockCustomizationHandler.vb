@@ -25,7 +25,7 @@ Namespace UIPlatforms.Bacnet.Configuration.ViewModel
         Private m_ReadButton As Button
         Private m_SyncButton As Button
         ''' <summary>
-        ''' Any recipient link reports its errors to the last recipient editor customized.
+        ''' A recipient link reports its errors to the recipient editor whose link was clicked.
         ''' </summary>
         Private m_RecipientEditor As PropertyEditor
 #End Region
@@ -84,6 +84,7 @@ Namespace UIPlatforms.Bacnet.Configuration.ViewModel
             selectDeviceLink.Enabled = True
 
             AddHandler selectDeviceLink.Click, Sub(clickSender As Object, clickEvent As EventArgs)
+                m_RecipientEditor = editor
                 SelectDevice(prop)
             End Sub
 
@@ -172,7 +173,7 @@ Namespace UIPlatforms.Bacnet.Configuration.ViewModel
             resource.UpdateUtcOffsetPropertyFromResource()
             resource.DevicePlatform.Device.GetService(Of IBacnetService)().SynchronizeDateTime(True)
             ' Re-reads the device time so the editor shows the synchronized value.
-            m_ReadButton.PerformClick()
+            ReadDeviceTime(viewResource)
         End Sub
 
         Private Sub WriteUtcOffsetFromTimezone(resource As BacnetDeviceResourceViewModel)
