@@ -11,7 +11,18 @@ Public NotInheritable Class LcdScreenPreviewHelper
     ''' <param name="previewContainer">The container of the preview.</param>
     ''' <param name="previewAreaHeight">The height of the preview area</param>
     Public Shared Sub UpdateScreenPreview(ByVal textLines As PowerList(Of CommonLcdScreenTextLineInfo), ByVal previewContainer As Control, ByVal previewAreaHeight As Integer)
+        Dim oldControls(previewContainer.Controls.Count - 1) As Control
+        previewContainer.Controls.CopyTo(oldControls, 0)
         previewContainer.Controls.Clear()
+        For Each oldControl As Control In oldControls
+            If TypeOf oldControl Is Label Then
+                Dim oldFont As Font = oldControl.Font
+                oldControl.Dispose()
+                oldFont.Dispose()
+            Else
+                oldControl.Dispose()
+            End If
+        Next
 
         For i As Integer = 0 To textLines.Count - 1
             Dim line As CommonLcdScreenTextLineInfo = textLines(i)
