@@ -75,14 +75,13 @@ Public Class DatabaseDeviceSelection
 
     Private Sub nweDevice_MouseDoubleClick(ByVal sender As Object, ByVal e As MouseEventArgs) Handles nweDevice.MouseDoubleClick
 
-        If SelectedDevice Is Nothing Then
-            MessageBox.Show("A device must be selected.", ApplicationInformation.ApplicationName, MessageBoxButtons.OK, MessageBoxIcon.Error)
-            Return
-        End If
-
         Dim node As Infragistics.Win.UltraWinTree.UltraTreeNode = nweDevice.GetNodeFromPoint(e.Location)
         ' Only a leaf under the pointer confirms; double-clicking a branch leaves it to expand.
         If node IsNot Nothing AndAlso node.Nodes.Count = 0 Then
+            If SelectedDevice Is Nothing Then
+                MessageBox.Show("A device must be selected.", ApplicationInformation.ApplicationName, MessageBoxButtons.OK, MessageBoxIcon.Error)
+                Return
+            End If
             DialogResult = System.Windows.Forms.DialogResult.OK
             Close()
         End If
