@@ -64,8 +64,8 @@ Public Class DeviceInformation
             ' Clear drops the keys, so they are set again; 887 relies on index 0.
             m_ImageList.Images.SetKeyName(0, "DeviceOnline")
             m_ImageList.Images.SetKeyName(1, "DeviceNotCommissionned")
-            Braretix.Shared.Runtime.CustomizablePropertyManager.DisposeImages(previousImages.ToArray)
         End If
+        Braretix.Shared.Runtime.CustomizablePropertyManager.DisposeImages(previousImages.ToArray)
     End Sub
 
     ''' <summary>
