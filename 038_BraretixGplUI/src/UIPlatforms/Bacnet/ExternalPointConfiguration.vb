@@ -481,17 +481,15 @@ Public Class ExternalPointConfiguration
                     UpdateFieldsVisibility()
 
                 Case e.Property Is res.UseCurrentDevice
+                    If m_ManualChange = False AndAlso res.UseCurrentDevice.Value = True AndAlso res.DeviceID.Value <> bacService.DeviceInstance Then
+                        res.DeviceID.Value = bacService.DeviceInstance
+                    End If
                     UpdateFieldsVisibility()
 
                 Case e.Property Is res.NetworkPointMode
                     LayoutLogic.SuspendLayout(Me.epeAccessType)
                     Me.epeAccessType.RefreshValue()
                     LayoutLogic.ResumeLayout(Me.epeAccessType)
-
-                Case e.Property Is res.UseCurrentDevice
-                    If m_ManualChange = False AndAlso res.UseCurrentDevice.Value = True AndAlso res.DeviceID.Value <> bacService.DeviceInstance Then
-                        res.DeviceID.Value = bacService.DeviceInstance
-                    End If
 
             End Select
         End If
@@ -580,7 +578,7 @@ Public Class ExternalPointConfiguration
         If extExternalPointResource.BindingType.Value = ExternalPointBindingType.DatabaseDevice Then
             ' Here the device is matched by the instance of its device object, not by
             ' DeviceInstance as when loading.
-            Dim selectedDevice As IDevice = extExternalPointResource.DevicePlatform.Device.GetRoot.GetService(Of IDatabaseExplorationService).FindFirstObject(Of IDevice)(Function(dev) dev.GetService(Of IBacnetService).DeviceObject.ObjectIdentifier.InstanceId = extExternalPointResource.DeviceID.Value)
+            Dim selectedDevice As IDevice = extExternalPointResource.DevicePlatform.Device.GetRoot.GetService(Of IDatabaseExplorationService).FindFirstObject(Of IDevice)(Function(dev) dev.GetService(Of IBacnetService) IsNot Nothing AndAlso dev.GetService(Of IBacnetService).DeviceObject.ObjectIdentifier.InstanceId = extExternalPointResource.DeviceID.Value)
             Dim bacService As IBacnetService = Nothing
 
             If selectedDevice Is Nothing = False Then
