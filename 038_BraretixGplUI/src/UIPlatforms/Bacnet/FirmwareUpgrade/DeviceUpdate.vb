@@ -34,6 +34,7 @@ Public Class DeviceUpdate
     Private m_NumberOfTicksDuration As Integer
     Private m_LastTotalRemainingTimeComputed As TimeSpan
     Private m_FirmwareFile As FirmwareFile
+    Private m_ReportedDeviceName As String
     ''' <summary>
     ''' This is 1 s in 100 ns ticks. It is used until a block has been timed, for example when the
     ''' first device is skipped before sending anything.
@@ -167,8 +168,8 @@ Public Class DeviceUpdate
     Private Sub bgWorker_DoWork(ByVal sender As System.Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles bgWorker.DoWork
 
 
-        ' The loop variable is the field itself, so the progress handlers on the UI thread can
-        ' read the device name.
+        ' The loop variable is the field itself, so the helper methods can read the current
+        ' device.
         For Each m_CurrentDevice In m_Wizard.GetData(Of UpgradeFirmwareWizardData)().SelectedDevices
 
 
@@ -235,6 +236,7 @@ Public Class DeviceUpdate
     Private Sub bgWorker_ReportProgress(ByVal sender As System.Object, ByVal e As System.ComponentModel.ProgressChangedEventArgs) Handles bgWorker.ProgressChanged
         ' The value is the 1-based block number, not a percentage. It is used directly as the bar
         ' value.
+        m_ReportedDeviceName = CStr(e.UserState)
         UpdateDeviceProgress(e.ProgressPercentage)
     End Sub
 
@@ -252,7 +254,7 @@ Public Class DeviceUpdate
         UpdateBlockEstimate()
         UpdateDuration()
 
-        lblCurrentDeviceName.Text = m_CurrentDevice.Name
+        lblCurrentDeviceName.Text = m_ReportedDeviceName
         lblCurrentDeviceName.Refresh()
 
     End Sub
@@ -276,6 +278,8 @@ Public Class DeviceUpdate
         m_TicksDurationComputedRecord(m_NumberOfTicksDuration) = m_LastTicksDurationComputed
         If (m_NumberOfTicksDuration < TicksDurationRecordSize) Then
             m_NumberOfTicksDuration += 1
+        Else
+            Array.Copy(m_TicksDurationComputedRecord, 1, m_TicksDurationComputedRecord, 0, TicksDurationRecordSize)
         End If
         Dim iTotal As Long
         For index As Integer = 0 To m_NumberOfTicksDuration - 1
@@ -357,7 +361,7 @@ Public Class DeviceUpdate
                     ' The Finally also runs on Return and on Throw. Once a cancel is pending, no
                     ' further progress is posted.
                     If Not bgWorker.CancellationPending Then
-                        bgWorker.ReportProgress(i + 1)
+                        bgWorker.ReportProgress(i + 1, m_CurrentDevice.Name)
                     End If
                 End Try
 
