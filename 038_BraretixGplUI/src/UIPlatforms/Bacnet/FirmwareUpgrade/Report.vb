@@ -13,8 +13,7 @@ Namespace UIPlatforms.Bacnet.FirmwareUpgrade
     Private m_Wizard As WizardManager
     Private m_PageMapIcon As Image
     ''' <summary>
-    ''' Holds the results in the same order as the grid rows, so a row index is also an index into
-    ''' this list.
+    ''' Holds the results in the order the wizard gave them.
     ''' </summary>
     Private m_UpdateInfoCollection As New List(Of UpgradeFirmwareResults)
 #End Region
@@ -23,9 +22,8 @@ Namespace UIPlatforms.Bacnet.FirmwareUpgrade
     Private Sub dgView_CellContentClick(sender As Object, e As DataGridViewCellEventArgs) Handles dgView.CellContentClick
       'If the clicked on a details link
       If (e.ColumnIndex = 3) AndAlso (e.RowIndex >= 0) Then
-        ' Relies on the rows staying in insertion order; a sorted grid would open the wrong
-        ' device.
-        Dim DeviceInfo As UpgradeFirmwareResults = m_UpdateInfoCollection(e.RowIndex)
+        ' Each row carries its own result in its Tag, so the grid order does not matter.
+        Dim DeviceInfo As UpgradeFirmwareResults = DirectCast(dgView.Rows(e.RowIndex).Tag, UpgradeFirmwareResults)
         Using resultDialog As New UpgradeResultDisplay
           resultDialog.UpgradeDeviceResult = DeviceInfo
           resultDialog.ShowDialog()
@@ -123,7 +121,8 @@ Namespace UIPlatforms.Bacnet.FirmwareUpgrade
         'Add the element in the list
         m_UpdateInfoCollection.Add(UpdateResult)
         'Add the device information in the grid view
-        dgView.Rows.Add(UpdateResult.DevicePath, imgObjects.Images(CInt(UpdateResult.DeviceStatus)), UpdateResult.StatusDescription, "Details")
+        Dim RowIndex As Integer = dgView.Rows.Add(UpdateResult.DevicePath, imgObjects.Images(CInt(UpdateResult.DeviceStatus)), UpdateResult.StatusDescription, "Details")
+        dgView.Rows(RowIndex).Tag = UpdateResult
       Next
 
       'Block the wizard
