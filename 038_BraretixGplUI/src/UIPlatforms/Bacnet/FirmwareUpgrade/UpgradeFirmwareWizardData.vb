@@ -96,18 +96,18 @@ Namespace UIPlatforms.Bacnet.FirmwareUpgrade
             sb.Append(System.Environment.NewLine)
 
             For Each DeviceInfo As UpgradeFirmwareResults In m_DeviceUpdateInfo
-                sb.Append(DeviceInfo.DevicePath)
+                sb.Append(QuoteCsvField(DeviceInfo.DevicePath))
                 sb.Append(CultureInfo.CurrentCulture.TextInfo.ListSeparator)
-                sb.Append(DeviceInfo.DeviceName)
+                sb.Append(QuoteCsvField(DeviceInfo.DeviceName))
                 sb.Append(CultureInfo.CurrentCulture.TextInfo.ListSeparator)
                 ' Writes the enum name, not its number; an undefined value gives Nothing and
                 ' leaves the cell empty.
                 sb.Append(System.Enum.GetName(GetType(UpgradeStatus), DeviceInfo.DeviceStatus))
                 sb.Append(CultureInfo.CurrentCulture.TextInfo.ListSeparator)
-                sb.Append(DeviceInfo.StatusDescription)
+                sb.Append(QuoteCsvField(DeviceInfo.StatusDescription))
                 sb.Append(CultureInfo.CurrentCulture.TextInfo.ListSeparator)
                 If Not String.IsNullOrEmpty(DeviceInfo.AdditionnalInfo) Then
-                    sb.Append(DeviceInfo.AdditionnalInfo)
+                    sb.Append(QuoteCsvField(DeviceInfo.AdditionnalInfo))
                 Else
                     sb.Append("N/A")
                 End If
@@ -170,6 +170,14 @@ Namespace UIPlatforms.Bacnet.FirmwareUpgrade
             Catch ex As Exception
                 Return New Version(0, 0)
             End Try
+        End Function
+
+        Private Shared Function QuoteCsvField(ByVal value As String) As String
+            If value Is Nothing Then Return String.Empty
+            If value.Contains(CultureInfo.CurrentCulture.TextInfo.ListSeparator) OrElse value.Contains("""") OrElse value.Contains(vbCr) OrElse value.Contains(vbLf) Then
+                Return """" & value.Replace("""", """""") & """"
+            End If
+            Return value
         End Function
     End Class
 
