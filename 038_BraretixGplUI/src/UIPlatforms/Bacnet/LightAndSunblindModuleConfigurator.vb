@@ -85,6 +85,7 @@ Public Class LightAndSunblindModuleConfigurator
 
       For Each ctrl As Control In controls_to_remove
          oflpLightAndSunblindModule.Controls.Remove(ctrl)
+         ctrl.Dispose()
       Next
    End Sub
 
