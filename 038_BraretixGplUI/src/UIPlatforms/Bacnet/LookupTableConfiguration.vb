@@ -360,14 +360,20 @@ Public Class LookupTableConfiguration
             If m_PanelNumberOfRows > 2 Then
                 ' Removes the row's last control, which is the output editor or the state text
                 ' box. That leaves the input editor last for the handler removal below.
-                pepValues.Controls.Remove(pepValues.Controls.Item(pepValues.Controls.Count - 1))
+                Dim removedControl As System.Windows.Forms.Control = pepValues.Controls.Item(pepValues.Controls.Count - 1)
+                pepValues.Controls.Remove(removedControl)
+                removedControl.Dispose()
                 ' State text rows add no output editor, so this list can be empty.
                 If m_OutputEditors.Count > 0 Then
                     m_OutputEditors.RemoveAt(m_OutputEditors.Count - 1)
                 End If
                 RemoveHandler CType(pepValues.Controls(pepValues.Controls.Count - 1), NumericPropertyEditor).BoundProperty.ValueChanged, AddressOf OnValidation
-                pepValues.Controls.Remove(pepValues.Controls.Item(pepValues.Controls.Count - 1))
-                pepValues.Controls.Remove(pepValues.Controls.Item(pepValues.Controls.Count - 1))
+                removedControl = pepValues.Controls.Item(pepValues.Controls.Count - 1)
+                pepValues.Controls.Remove(removedControl)
+                removedControl.Dispose()
+                removedControl = pepValues.Controls.Item(pepValues.Controls.Count - 1)
+                pepValues.Controls.Remove(removedControl)
+                removedControl.Dispose()
                 m_InputEditors.RemoveAt(m_InputEditors.Count - 1)
                 m_PanelNumberOfRows -= 1
             End If
