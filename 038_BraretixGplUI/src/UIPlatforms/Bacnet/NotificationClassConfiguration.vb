@@ -202,8 +202,8 @@ Public Class NotificationClassConfiguration
             If String.IsNullOrEmpty(e.TreeNode.Text) Then
                 MessageBox.Show("The object name cannot be empty.", CStr(ApplicationInformation.ApplicationName), MessageBoxButtons.OK, MessageBoxIcon.Error)
                 e.TreeNode.Text = resource.Name
-            ElseIf Not String.Equals(e.TreeNode.Text, resource.Name, StringComparison.InvariantCultureIgnoreCase) Then
-                If IsNameAlreadyInUse(e.TreeNode.Text) Then
+            ElseIf Not String.Equals(e.TreeNode.Text, resource.Name, StringComparison.Ordinal) Then
+                If Not String.Equals(e.TreeNode.Text, resource.Name, StringComparison.InvariantCultureIgnoreCase) AndAlso IsNameAlreadyInUse(e.TreeNode.Text) Then
                     MessageBox.Show(String.Format("The object name '{0}' is already in use.", e.TreeNode.Text), CStr(ApplicationInformation.ApplicationName), MessageBoxButtons.OK, MessageBoxIcon.Error)
                     ' The rejected text is replaced by the resource's current name.
                     e.TreeNode.Text = resource.Name
@@ -218,6 +218,10 @@ Public Class NotificationClassConfiguration
     End Sub
 
     Private Sub lnklAddRecipient_LinkClicked(sender As Object, e As LinkLabelLinkClickedEventArgs) Handles lnklAddRecipient.LinkClicked
+        If m_CurrentNotificationResource Is Nothing Then
+            Return
+        End If
+
         ' This check also guarantees that GetNextAvailableDestinationName finds a free name. With
         ' fewer than the maximum destinations present, at least one of "Destination 1" to
         ' "Destination <maximum>" is unused.
