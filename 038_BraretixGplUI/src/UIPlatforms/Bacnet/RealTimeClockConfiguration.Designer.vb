@@ -70,11 +70,11 @@ Partial Class RealTimeClockConfiguration
         '
         'btnCancel
         '
-        Me.btnCancel.Location = New System.Drawing.Point(1325, 3)
+        Me.btnCancel.Location = New System.Drawing.Point(485, 3)
         '
         'btnOK
         '
-        Me.btnOK.Location = New System.Drawing.Point(1050, 3)
+        Me.btnOK.Location = New System.Drawing.Point(404, 3)
         '
         'grpDstOptions
         '
