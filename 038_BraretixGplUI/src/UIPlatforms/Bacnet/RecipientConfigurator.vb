@@ -141,6 +141,7 @@ Namespace UIPlatforms.Bacnet
 					' set to 0 and the error is shown on the editor.
 					If deviceInstancetmp > 0 Then
 						Recipient.DeviceObjectInstance.Value = deviceInstancetmp
+						npeDeviceInstance.CustomError = String.Empty
 					Else
 						Recipient.DeviceObjectInstance.Value = 0
 						npeDeviceInstance.CustomError = String.Format("Invalid device instance ({0})", deviceInstancetmp)
@@ -172,6 +173,9 @@ Namespace UIPlatforms.Bacnet
 		Private Function GetIpAddress() As IPAddress
 			Dim address As IPAddress = Nothing
 			IPAddress.TryParse(tbIpAddress.Text, address)
+			If address IsNot Nothing AndAlso address.AddressFamily <> System.Net.Sockets.AddressFamily.InterNetwork Then
+				address = Nothing
+			End If
 
 			Return address
 		End Function
