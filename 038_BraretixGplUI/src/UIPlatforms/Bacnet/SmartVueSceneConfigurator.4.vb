@@ -261,9 +261,9 @@ Partial Public Class SmartVueSceneConfigurator
             End If
 
             'If the node text was really changed
-            If Not String.Equals(e.TreeNode.Text, CType(e.TreeNode.Tag, ISmartVueEntity).Name.Value, StringComparison.InvariantCultureIgnoreCase) Then
+            If Not String.Equals(e.TreeNode.Text, CType(e.TreeNode.Tag, ISmartVueEntity).Name.Value, StringComparison.Ordinal) Then
                 'Check if the new node name does not already exist in all entity collection
-                If CType(e.TreeNode.Tag, ISmartVueEntity).NameAlreadyExist(e.TreeNode.Text) Then
+                If Not String.Equals(e.TreeNode.Text, CType(e.TreeNode.Tag, ISmartVueEntity).Name.Value, StringComparison.InvariantCultureIgnoreCase) AndAlso CType(e.TreeNode.Tag, ISmartVueEntity).NameAlreadyExist(e.TreeNode.Text) Then
                     MessageBox.Show($"The object name '{e.TreeNode.Text}' is already in use.", ApplicationInformation.ApplicationName, MessageBoxButtons.OK, MessageBoxIcon.Error)
                     'Reset initial node text
                     e.TreeNode.Text = CType(e.TreeNode.Tag, ISmartVueEntity).Name.Value
