@@ -63,6 +63,13 @@ Public Class WirelessInputAlarmsConfiguration
         Me.Close()
     End Sub
 
+    Private Sub WirelessInputAlarmsConfiguration_FormClosing(ByVal sender As System.Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
+        ' Any close that is not OK (close box, Alt+F4, Escape) writes the snapshot back.
+        If Me.DialogResult <> DialogResult.OK Then
+            RestoreLastSavedAlarmsConfiguration()
+        End If
+    End Sub
+
     Private Sub InitializeView()
         Me.Text = String.Format("{0} Alarms Configuration", WirelessInputResource.CustomInputName.Value)
 
