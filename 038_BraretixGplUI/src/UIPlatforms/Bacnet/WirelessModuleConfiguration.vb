@@ -284,20 +284,25 @@ Public Class WirelessModuleConfiguration
     End Sub
 
     ''' <summary>
-    ''' Rebuilds the tabs only. The sensor information group and the enumeration helpers are left as
-    ''' they are.
+    ''' Rebuilds the tabs only. The sensor information group is left as it is; the input editors'
+    ''' enumeration helpers are disposed and recreated with the tabs.
     ''' </summary>
     Private Sub DisplayInputsForRepeatTime()
 
         'remove all property editors and create new ones
         RemoveEventHandlers()
+        DisposeEnumerationHelpers()
 
         Win.Controls.LayoutLogic.SuspendLayout(Me.bgPanel)
 
         Me.tcInputs.TabPages.Clear()
 
         For Each relation As ResourceRelationship In Me.Resource.GetRelationsAsSource(GetType(BacnetWirelessInputResource))
-            Me.DisplaySensorInput(CType(relation.ToResource, BacnetWirelessInputResource))
+            Try
+                Me.DisplaySensorInput(CType(relation.ToResource, BacnetWirelessInputResource))
+            Catch ex As Exception
+                ErrorManager.LogError(ex)
+            End Try
         Next
 
         Win.Controls.LayoutLogic.ResumeLayout(Me.bgPanel)
