@@ -201,7 +201,7 @@ Namespace UIPlatforms.Common
                     ' For a 15 pixel row and a 13 pixel font the text starts 1 pixel below the row
                     ' top.
                     e.Graphics.DrawString(item.Name, Me.Font, textBrush, _
-                                          e.Bounds.X + rectColor.X + rectColor.Width + 2, _
+                                          rectColor.X + rectColor.Width + 2, _
                                           e.Bounds.Y + (e.Bounds.Height - Me.Font.Height) / 2)
 
                     If (e.State And DrawItemState.NoFocusRect) = 0 Then
