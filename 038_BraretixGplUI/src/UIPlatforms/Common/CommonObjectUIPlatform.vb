@@ -119,14 +119,13 @@ Namespace UIPlatforms.Common
                 If _block IsNot Nothing Then
                     ' Several enum values may map to the same block type, and they then share its
                     ' group.
-                    If Not m_GroupCommands.ContainsKey(_block) Then
+                    If Not m_GroupCommands.ContainsKey(_block) OrElse m_GroupCommands(_block) IsNot parentmodulecommand Then
                         m_GroupCommands(_block) = parentmodulecommand
                         RegisterObjectAction(_block, parentmodulecommand)
                     End If
-                    ' From here on the loop uses whichever group is stored for this block type,
-                    ' which may come from an earlier call. Block types first seen after that are
-                    ' registered with that same group, so this method registers each block type
-                    ' only once.
+                    ' From here on the loop uses the group stored for this block type, which is
+                    ' always the group created by this call, so each call registers each block
+                    ' type only once.
                     parentmodulecommand = m_GroupCommands(_block)
                     AddStaticModuleGroupCommands(parentmodulecommand, CType(item, ModuleObjectCommandGroup))
                 End If
