@@ -218,6 +218,7 @@ Namespace UIPlatforms.Common.Configuration
                 m_EnabledImage = Nothing
                 m_DisabledImage = Nothing
                 m_ErrorImage = Nothing
+                UpdateImage()
                 Exit Sub
             End If
 
