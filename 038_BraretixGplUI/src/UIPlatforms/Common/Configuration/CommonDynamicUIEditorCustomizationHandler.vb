@@ -90,7 +90,10 @@ Namespace UIPlatforms.Common.Configuration
         ''' Evaluates the customized editor and set it into error if any. Returns true if an error is set, false otherwise.
         ''' </summary>
         Protected Overridable Function EvaluateCustomizedEditorError(ByVal editor As PropertyEditor, ByVal editorCustomizationInfo As CommonEditorCustomizationInfo) As Boolean
-            ' The Icon must be set here because it is dereferenced without a check.
+            ' An info without an icon has no error to show.
+            If editorCustomizationInfo.Icon Is Nothing Then
+                Return False
+            End If
             editorCustomizationInfo.Icon.ErrorMessage = Me.GetConfigurationIconErrorMessage(editorCustomizationInfo.Icon)
             Return Not String.IsNullOrEmpty(editorCustomizationInfo.Icon.ErrorMessage)
         End Function
