@@ -72,14 +72,14 @@ Namespace UIPlatforms.Common.Configuration
         End Sub
 
         ''' <summary>
-        ''' Handlers are removed from the property's current Value using the delegates stored at
-        ''' registration.
+        ''' Handlers are removed from the list instance they were attached to, using the delegates
+        ''' stored at registration.
         ''' </summary>
         Public Overrides Sub Dispose()
             For Each reg As RegisteredProperty In RegisteredProperties.Values
                 Dim currentReg = RegisteredProperties(reg.Property)
-                ReflectionTools.UnregisterEventHandler(reg.Property.Value, "Inserting", currentReg.InsertingHandler)
-                ReflectionTools.UnregisterEventHandler(reg.Property.Value, "Removing", currentReg.RemovingHandler)
+                ReflectionTools.UnregisterEventHandler(currentReg.Target, "Inserting", currentReg.InsertingHandler)
+                ReflectionTools.UnregisterEventHandler(currentReg.Target, "Removing", currentReg.RemovingHandler)
             Next
 
             RegisteredProperties.Clear()
@@ -108,9 +108,11 @@ Namespace UIPlatforms.Common.Configuration
             Public Property [Property] As [Shared].Properties.ObjectProperty
             Public InsertingHandler As [Delegate]
             Public RemovingHandler As [Delegate]
+            Public Target As Object
 
             Public Sub New(prop As ObjectProperty, insertinghandler As [Delegate], removinghandler As [Delegate])
                 Me.Property = prop
+                Me.Target = prop.Value
                 Me.InsertingHandler = insertinghandler
                 Me.RemovingHandler = removinghandler
             End Sub
