@@ -146,12 +146,13 @@ Namespace UIPlatforms.Common.Configuration
 
         ''' <summary>
         ''' A type change can make the reference resolve or stop resolving, so the link state is
-        ''' recomputed. Only the first editor bound to the root event's property is updated.
+        ''' recomputed. Only the first editor whose reference owns the root event's type-name
+        ''' property is updated.
         ''' </summary>
         Private Sub OnResourceTypeChanged(sender As Object, e As PropertyValueChangedEventArgs)
             For Each editor As PropertyEditor In EditorCustomizationInfos.Keys
-                If editor.BoundProperty Is e.RootEvent.Property Then
-                    Dim customizationInfo As ResourceInstanceEditorCustomizationInfo = CType(EditorCustomizationInfos.Item(editor), ResourceInstanceEditorCustomizationInfo)
+                Dim customizationInfo As ResourceInstanceEditorCustomizationInfo = CType(EditorCustomizationInfos.Item(editor), ResourceInstanceEditorCustomizationInfo)
+                If customizationInfo.ResourceReference.ResourceTypeName Is e.RootEvent.Property Then
                     customizationInfo.ConfigureLink.Enabled = (customizationInfo.ResourceReference.GetResourceReference IsNot Nothing)
                     Exit For
                 End If
