@@ -59,7 +59,7 @@ Namespace UIPlatforms.Common.Configuration.ObjectTree
 
 		''' <summary>
 		''' Handlers are attached to the resource manager of the project current at construction.
-		''' OnProjectChanged detaches them from the old project.
+		''' OnProjectChanged detaches them from the old project and attaches them to the new one.
 		''' </summary>
 		Public Sub New(ByVal application As GplApplication)
 			m_Application = application
@@ -466,8 +466,8 @@ Namespace UIPlatforms.Common.Configuration.ObjectTree
 			If Not TypeOf obj Is PropertyContainerDisplayableObject OrElse DirectCast(obj, PropertyContainerDisplayableObject).Container Is Nothing OrElse
 							Not BindableVariableGroupCreationHelper.HasBindableProperties(DirectCast(obj, PropertyContainerDisplayableObject).Container, DirectCast(obj, PropertyContainerDisplayableObject).Container.Properties.ToList(), True) Then
 
-				actions.Remove(BindToExistingConfigurationVariableGroupActionText)
-				actions.Remove(RemoveAllBindingsActionText)
+				actions.Remove(BindToExistingConfigurationVariableGroupActionName)
+				actions.Remove(RemoveAllBindingsActionName)
 			End If
 		End Sub
 
@@ -752,6 +752,12 @@ Namespace UIPlatforms.Common.Configuration.ObjectTree
 				RemoveHandler e.OldProject.Project.ResourceManager.Relations.Inserted, AddressOf OnRelationAdded
 				RemoveHandler e.OldProject.Project.ResourceManager.Relations.Removed, AddressOf OnRelationRemoved
 			End If
+			If m_Application.ProjectManager IsNot Nothing Then
+				AddHandler m_Application.ProjectManager.Project.ResourceManager.ResourceAdded, AddressOf OnResourceAdded
+				AddHandler m_Application.ProjectManager.Project.ResourceManager.ResourceRemoved, AddressOf OnResourceRemoved
+				AddHandler m_Application.ProjectManager.Project.ResourceManager.Relations.Inserted, AddressOf OnRelationAdded
+				AddHandler m_Application.ProjectManager.Project.ResourceManager.Relations.Removed, AddressOf OnRelationRemoved
+			End If
 		End Sub
 
 		''' <summary>
@@ -847,13 +853,18 @@ Namespace UIPlatforms.Common.Configuration.ObjectTree
 		End Sub
 
 		Protected Overridable Sub OnRelationRemoved(ByVal sender As Object, ByVal e As PowerListEventArgs(Of ResourceRelationship))
+			Dim excludedObjects As New List(Of DisplayableResource)()
 			Dim displayableObject As DisplayableResource = GetObjectForResource(CType(e.Element.FromResource, AdvancedConfigurableResource), Me.DisplayableObjects)
-			If displayableObject IsNot Nothing AndAlso displayableObject.SupportsSubObjects AndAlso TypeOf e.Element.ToResource Is AdvancedConfigurableResource Then
-				Dim subObject As DisplayableResource = GetObjectForResource(CType(e.Element.ToResource, AdvancedConfigurableResource), displayableObject.DisplayableObjects)
-				If subObject IsNot Nothing Then
-					displayableObject.DisplayableObjects.Remove(subObject)
+			While displayableObject IsNot Nothing
+				If displayableObject.SupportsSubObjects AndAlso TypeOf e.Element.ToResource Is AdvancedConfigurableResource Then
+					Dim subObject As DisplayableResource = GetObjectForResource(CType(e.Element.ToResource, AdvancedConfigurableResource), displayableObject.DisplayableObjects)
+					If subObject IsNot Nothing Then
+						displayableObject.DisplayableObjects.Remove(subObject)
+					End If
 				End If
-			End If
+				excludedObjects.Add(displayableObject)
+				displayableObject = GetObjectForResource(CType(e.Element.FromResource, AdvancedConfigurableResource), Me.DisplayableObjects, excludedObjects)
+			End While
 		End Sub
 
 #End Region
