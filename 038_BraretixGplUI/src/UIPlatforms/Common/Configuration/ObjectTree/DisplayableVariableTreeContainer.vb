@@ -287,6 +287,7 @@ Public Class DisplayableVariableTreeContainer
                         AddVariableComponentInfoHolderToChildNodes(obj, targetGroup.ChildNodes, infoHolder)
                     End If
                 Catch ex As Exception
+                    MessageBox.Show(String.Format("Unable to import the configuration variable group export file ""{0}"".{1}{1}{2}", fileName, Environment.NewLine, ex.Message), ApplicationInformation.ApplicationName, MessageBoxButtons.OK, MessageBoxIcon.Error)
                 Finally
                     ' The cursor is reset here, so it is also restored after the early Returns
                     ' above.
