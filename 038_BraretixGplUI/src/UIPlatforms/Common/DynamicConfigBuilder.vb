@@ -238,7 +238,7 @@ Partial Public Class DynamicConfigBuilder
             If dlg.ShowDialog() = DialogResult.OK Then
 
                 ' Read asm definition from file.
-                Using stream As FileStream = New FileStream(dlg.FileName, FileMode.Open)
+                Using stream As FileStream = New FileStream(dlg.FileName, FileMode.Open, FileAccess.Read)
                     Using formatter As ZipFormatter = New ZipFormatter(New XmlFormatter())
                         ' Each imported assembly goes through Assemblies.Add, so OnAssemblyAdded
                         ' builds its view. A file holding anything but an AssemblyCollection makes
@@ -374,7 +374,7 @@ Partial Public Class DynamicConfigBuilder
 
         ' Move each object in the list according to the direction.
         For Each node In dynNodes
-            If node.HasSibling(pos) Then
+            If node.HasSibling(pos) AndAlso Not dynNodes.Contains(node.GetSibling(pos)) Then
                 If TypeOf node.Tag Is Assembly Then
                     ' Assembly node text embeds the assembly's list index. After any assembly
                     ' move, every assembly node is renamed, not just the two that swapped.
@@ -558,7 +558,7 @@ Partial Public Class DynamicConfigBuilder
         End If
     End Sub
 
-    Private Sub utvObjects_DragLeave(sender As Object, e As EventArgs) Handles utvObjects.DragLeave
+    Private Sub utvObjects_DragLeave(sender As Object, e As EventArgs) Handles utvObjects.DragLeave, utvAssemblies.DragLeave
         Me.m_DrawFilter.ClearDropHighlight()
     End Sub
 
@@ -615,6 +615,10 @@ Partial Public Class DynamicConfigBuilder
         If asmNode IsNot Nothing Then
             asmNode.Remove()
         End If
+
+        For Each otherNode As UltraTreeNode In Me.utvAssemblies.Nodes
+            UpdateDynamicObjectNodeText(otherNode, DirectCast(otherNode.Tag, DynamicConfigObject))
+        Next
 
         For Each cmd In asm.Commands
             RemoveCommandFromView(cmd)
@@ -859,6 +863,7 @@ Partial Public Class DynamicConfigBuilder
 #Region "TreeViewDrawFilter"
     Private Sub m_DrawFilter_Invalidate(sender As Object, e As EventArgs) Handles m_DrawFilter.Invalidate
         Me.utvObjects.Invalidate()
+        Me.utvAssemblies.Invalidate()
     End Sub
 
     Private Sub m_DrawFilter_QueryStateAllowedForNode(sender As Object, e As TreeViewDrawFilter.QueryStateAllowedForNodeEventArgs) Handles m_DrawFilter.QueryStateAllowedForNode
