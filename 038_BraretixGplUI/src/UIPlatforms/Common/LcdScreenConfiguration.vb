@@ -73,13 +73,25 @@ Public Class LcdScreenConfiguration
 #Region "OK/Cancel buttons section"
 
     ''' <summary>
-    ''' Pages are saved in order, and each one writes to ConfigurationHolder at once. When a later
-    ''' page fails, the earlier pages' values are already in the holder.
+    ''' The language page is checked and the password page saved first, because only these can
+    ''' fail, so no page writes to ConfigurationHolder unless every page succeeds.
     ''' </summary>
     Private Sub OK_Button_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles OK_Button.Click
 
         ' Clear all errors.
         errProvider.Clear()
+
+        If (Not IsLanguagePageValid()) Then
+            lcdScreenPages.SelectedTab = tabLanguage
+            Exit Sub
+
+        End If
+
+        If (Not SavePasswordPage()) Then
+            lcdScreenPages.SelectedTab = tabPasswords
+            Exit Sub
+
+        End If
 
         ' Save main page.
         If (Not SaveMainPage()) Then
@@ -91,12 +103,6 @@ Public Class LcdScreenConfiguration
 
         If (Not SaveAboutPage()) Then
             lcdScreenPages.SelectedTab = tabAboutPage
-            Exit Sub
-
-        End If
-
-        If (Not SavePasswordPage()) Then
-            lcdScreenPages.SelectedTab = tabPasswords
             Exit Sub
 
         End If
@@ -267,6 +273,7 @@ Public Class LcdScreenConfiguration
         LayoutLogic.SuspendLayout(flpMainPageTextLines)
         ' Remove textline.
         flpMainPageTextLines.Controls.Remove(parent)
+        parent.Dispose()
 
         ' Rename all textlines according to their placement.
         LcdScreenConfigurationHelper.UpdateTextLineNames(flpMainPageTextLines)
@@ -290,6 +297,7 @@ Public Class LcdScreenConfiguration
         LayoutLogic.SuspendLayout(flpAboutPageTextLines)
         ' Remove textline.
         flpAboutPageTextLines.Controls.Remove(parent)
+        parent.Dispose()
 
         ' Rename all textlines according to their placement.
         LcdScreenConfigurationHelper.UpdateTextLineNames(flpAboutPageTextLines)
@@ -680,7 +688,7 @@ Public Class LcdScreenConfiguration
         Return isValid
 
     End Function
-    Private Function SaveLanguagePage() As Boolean
+    Private Function IsLanguagePageValid() As Boolean
 
         Dim errorFound As Boolean
         ' At least one language must stay enabled.
@@ -702,7 +710,11 @@ Public Class LcdScreenConfiguration
             errorFound = True
         End If
 
-        If errorFound Then
+        Return Not errorFound
+    End Function
+    Private Function SaveLanguagePage() As Boolean
+
+        If (Not IsLanguagePageValid()) Then
             Return False
         End If
 
