@@ -58,6 +58,12 @@ Namespace UIPlatforms.Common
         End Sub
 
         Public Shared Sub UpdateScreenPreview(textLineContainer As Control, previewContainer As Control, previewAreaHeight As Integer)
+            For j As Integer = previewContainer.Controls.Count - 1 To 0 Step -1
+                Dim oldCtl As Control = previewContainer.Controls(j)
+                Dim oldFont As Drawing.Font = oldCtl.Font
+                oldCtl.Dispose()
+                If oldFont IsNot previewContainer.Font Then oldFont.Dispose()
+            Next
             previewContainer.Controls.Clear()
 
             For i As Integer = 0 To textLineContainer.Controls.Count - 1
