@@ -303,6 +303,9 @@ Public Class ObjectReferenceForm
     Private Sub RefreshList()
         ' The analyzer must be set, since both the query and the filtering of results read its
         ' SelectedReferenceables.
+        If Me.m_ObjectReferenceAnalyzer Is Nothing Then
+            Return
+        End If
         Dim query As New ReferenceAnalysisQuery()
         query.Options = New ReferenceAnalysisOptions()
         query.Options.Scope = ReferenceAnalysisScope.Global
@@ -375,9 +378,13 @@ Public Class ObjectReferenceForm
             End If
 
             ' delete infos object (delete in adapted table)
-            Me.Remove(info)
+            Me.SelectableReferenceables.Remove(info)
 
         Next
+
+        'Update the totals and reposition the labels.
+        Me.m_TotalNumberOfItemsLabel.Text = String.Format(" {0} items ", Me.SelectableReferenceables.Count)
+        Me.LabelSelectionCount.Location = New Point(Me.m_TotalNumberOfItemsLabel.Left + Me.m_TotalNumberOfItemsLabel.Width, Me.m_TotalNumberOfItemsLabel.Top)
     End Sub
 
     ''' <summary>
