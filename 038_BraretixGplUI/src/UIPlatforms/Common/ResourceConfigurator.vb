@@ -64,7 +64,7 @@ Public Class ResourceConfigurator
 
                 ' Select the parent node if the resource is a dynamic resource that can not be created automatically.
                 If ResourceConfiguratorManager.IsDynamicResource(Me.ResourceToSelect.GetType()) AndAlso treeViewNode.Parent IsNot Nothing Then
-                    treeViewNode.Parent.Selected = True
+                    treeViewNode = treeViewNode.Parent
                 End If
 
                 Me.utvResources.SelectedNodes.Clear()
@@ -198,9 +198,9 @@ Public Class ResourceConfigurator
     End Sub
 
     ''' <summary>
-    ''' Only an empty name is rejected; it is replaced by the previous name. The comparison ignores
-    ''' case, so renaming "Pump" to "pump" leaves the resource name unchanged while the node shows
-    ''' "pump". Only resource nodes offer Rename.
+    ''' Only an empty name is rejected; it is replaced by the previous name. The comparison is
+    ''' case-sensitive, so renaming "Pump" to "pump" updates the resource name to match the node.
+    ''' Only resource nodes offer Rename.
     ''' </summary>
     Private Sub utvResources_AfterLabelEdit(sender As Object, e As Infragistics.Win.UltraWinTree.NodeEventArgs) Handles utvResources.AfterLabelEdit
         ' Ensure that the resource name does not contain any dots and bad characters.
@@ -212,7 +212,7 @@ Public Class ResourceConfigurator
                     MessageBox.Show("The object name cannot be empty.", ApplicationInformation.ApplicationName, MessageBoxButtons.OK, MessageBoxIcon.Error)
 
                     e.TreeNode.Text = DirectCast(resourceActions.ResourceInfo, ResourceUsageInfo).Name
-                ElseIf Not String.Equals(e.TreeNode.Text, DirectCast(resourceActions.ResourceInfo, ResourceUsageInfo).Name, StringComparison.InvariantCultureIgnoreCase) Then
+                ElseIf Not String.Equals(e.TreeNode.Text, DirectCast(resourceActions.ResourceInfo, ResourceUsageInfo).Name, StringComparison.Ordinal) Then
                     DirectCast(resourceActions.ResourceInfo, ResourceUsageInfo).Name = e.TreeNode.Text
                 End If
             End If
