@@ -428,7 +428,7 @@ Namespace UIPlatforms.Common
     Private Function GetExcludedValues(ByVal selectedItems As List(Of IndexItem), ByVal items As List(Of IndexItem)) As List(Of Integer)
       Dim excludedValues As New List(Of Integer)
       For Each element As IndexItem In items
-        If ((Not selectedItems.Contains(element)) AndAlso (Not String.IsNullOrEmpty(element.NewNumber))) Then excludedValues.Add(CInt(element.NewNumber))
+        If ((Not selectedItems.Contains(element)) AndAlso IsNumeric(element.NewNumber)) Then excludedValues.Add(CInt(element.NewNumber))
       Next
       Return excludedValues
     End Function
@@ -847,15 +847,17 @@ Namespace UIPlatforms.Common
     End Sub
 
     ''' <summary>
-    ''' The drop-down offers a blank entry plus the current numbers not already taken as any item's
-    ''' new number. The row's own new number is added back so its present choice stays selectable.
+    ''' The drop-down offers a blank entry plus the current numbers of the row's type not already
+    ''' taken as a new number of that type. The row's own new number is added back so its present
+    ''' choice stays selectable.
     ''' Sorting by integer key puts the blank, under key 0, first.
     ''' </summary>
     Private Sub CreateCellComboDropDownList(ByVal e As Infragistics.Win.UltraWinTree.BeforeCellEnterEditModeEventArgs)
       Dim resource As IndexItem = CType(e.Node.Tag, IndexItem)
       If (resource Is Nothing) Then Return
-      Dim values As New List(Of String)(GetValueList())
-      For Each element As IndexItem In Items.Values
+      Dim typeItems As List(Of IndexItem) = GetSingleTypeItems(resource.Resource.GetType())
+      Dim values As New List(Of String)(typeItems.Select(Function(i) i.Number))
+      For Each element As IndexItem In typeItems
         If ((Not String.IsNullOrEmpty(element.NewNumber)) AndAlso (values.Contains(element.NewNumber))) Then values.Remove(element.NewNumber)
       Next
       Dim sortedValues As SortedDictionary(Of Integer, Infragistics.Win.ValueListItem) = New SortedDictionary(Of Integer, Infragistics.Win.ValueListItem)
