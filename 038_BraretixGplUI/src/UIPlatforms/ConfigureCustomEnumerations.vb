@@ -305,7 +305,7 @@ Public Class ConfigureCustomEnumerations
                 e.TreeNode.Text = m_PreviousEnumerationName
 
                 ' m_PreviousEnumerationName is only set by the Rename command and is reset to
-                ' empty after each rejected edit. When it is Nothing or blank, the edit came from
+                ' empty after each edit. When it is Nothing or blank, the edit came from
                 ' adding or duplicating, so an invalid name deletes the new enumeration instead of
                 ' reverting it.
                 If m_PreviousEnumerationName Is Nothing Then
@@ -325,6 +325,7 @@ Public Class ConfigureCustomEnumerations
                     esTreeView.SelectedEnumeration.Name = e.TreeNode.Text
                     Me.m_SelectedEnumeration = e.TreeNode.Tag
                 End If
+                m_PreviousEnumerationName = String.Empty
             End If
 
         Else
