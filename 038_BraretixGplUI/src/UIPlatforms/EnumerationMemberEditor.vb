@@ -164,9 +164,9 @@ Public Class EnumerationMemberEditor
             For Each enumMember As CustomEnumerations.IEnumerationMember In m_Enumeration.Members
 
                 If (Not enumMember Is m_EnumerationMember) Then
-                    ' Every other member is tested for containing either limit. The first clash
-                    ' stops the loop.
-                    If (((Not isError) AndAlso (enumMember.ContainsValue(m_LowLimitProperty.Value))) OrElse (enumMember.ContainsValue(m_HighLimitProperty.Value))) Then
+                    ' Every other member is tested for containing either limit, or for starting
+                    ' inside the new range. The first clash stops the loop.
+                    If (((Not isError) AndAlso (enumMember.ContainsValue(m_LowLimitProperty.Value))) OrElse (enumMember.ContainsValue(m_HighLimitProperty.Value)) OrElse ((Not isError) AndAlso RangeEnclosesMember(enumMember))) Then
                         ErrorProvider1.SetError(npeHighLimit, "Value already present in the enumeration")
                         isError = True
                         Exit For
@@ -193,6 +193,20 @@ Public Class EnumerationMemberEditor
         End If
 
     End Sub
+
+    Private Function RangeEnclosesMember(ByVal member As CustomEnumerations.IEnumerationMember) As Boolean
+        Dim memberStart As Double
+        If TypeOf member Is FixedValueEnumerationMember Then
+            memberStart = DirectCast(member, FixedValueEnumerationMember).NumericValue
+        ElseIf TypeOf member Is RangeEnumerationMember Then
+            Dim range As RangeEnumerationMember = DirectCast(member, RangeEnumerationMember)
+            memberStart = Math.Min(range.StartValue, range.EndValue)
+        Else
+            Return False
+        End If
+        ' A range runs from its lower to its higher limit, in whichever order they were given.
+        Return memberStart >= Math.Min(m_LowLimitProperty.Value, m_HighLimitProperty.Value) AndAlso memberStart < Math.Max(m_LowLimitProperty.Value, m_HighLimitProperty.Value)
+    End Function
 
     Private Sub btnCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCancel.Click
         Me.DialogResult = System.Windows.Forms.DialogResult.Cancel
