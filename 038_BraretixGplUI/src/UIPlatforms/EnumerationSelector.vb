@@ -231,7 +231,19 @@ Namespace UIPlatforms
         node = node.Parent
       End If
 
-      node.Nodes.Add(enumNode)
+      ' A container that has not been loaded yet gets its existing contents first, so expanding it
+      ' later still shows them.
+      If Not node.HasNodes Then
+        ExpandBranchOfTreeView(node)
+        For Each childNode As UltraTreeNode In node.Nodes
+          If childNode.Tag Is enumeration Then
+            enumNode = childNode
+            Exit For
+          End If
+        Next
+      End If
+
+      If enumNode.Parent Is Nothing Then node.Nodes.Add(enumNode)
 
       If autoSelect Then
         SelectedNodes.Clear()
@@ -256,14 +268,16 @@ Namespace UIPlatforms
     ''' <param name="enumeration">The enumeration to select.</param>
     Public Sub FindAndLoadEnumerationInTreeView(enumeration As Enumeration)
 
-      ' Every manager's contents are added before searching. The loop stops at the first top-level
+      ' Every manager's contents are loaded, unless already present, before searching. The loop stops at the first top-level
       ' node whose tag is not a container.
       For Each manager As UltraTreeNode In Nodes
         Dim container As IEnumerationContainer = TryCast(manager.Tag, IEnumerationContainer)
         If container Is Nothing Then
           Exit For
         Else
-          AddContainerElementsToTreeView(container, manager)
+          If Not manager.HasNodes Then
+            AddContainerElementsToTreeView(container, manager)
+          End If
 
           If TypeOf container Is IEnumerationManager Then
             ' Only managers that resolve the key are searched in the tree.
