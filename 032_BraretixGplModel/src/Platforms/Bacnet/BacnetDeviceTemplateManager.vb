@@ -38,8 +38,8 @@ Namespace Platforms.Bacnet
         End Property
 
         ''' <summary>
-        ''' Filtering runs here once. SetListOfSupportedModelTypes only affects construction if it
-        ''' is called before the first read of Instance.
+        ''' Filtering runs here and in ReloadTemplates. SetListOfSupportedModelTypes only affects
+        ''' construction if it is called before the first read of Instance.
         ''' </summary>
         Private Sub New()
             Me.ReadDeviceTemplatesFromResource(Assembly.GetExecutingAssembly(), "BacnetDeviceTemplates.xml")
@@ -111,10 +111,11 @@ Namespace Platforms.Bacnet
         End Sub
 
         ''' <summary>
-        ''' Unlike the constructor, this does not call RemoveUnsupportedModelTypes.
+        ''' Like the constructor, this also calls RemoveUnsupportedModelTypes.
         ''' </summary>
         Public Sub ReloadTemplates()
             Me.ReadDeviceTemplatesFromResource(Assembly.GetExecutingAssembly(), "BacnetDeviceTemplates.xml")
+            RemoveUnsupportedModelTypes()
         End Sub
     End Class
 End Namespace
