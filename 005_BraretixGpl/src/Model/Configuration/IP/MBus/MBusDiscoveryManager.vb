@@ -238,10 +238,12 @@ Namespace Model.Configuration.IP.MBus
 
          ' Only signals the worker and does not wait for it. The field is Nothing when no task
          ' exists or after one has finished.
-         If (m_CancellationTokenSource IsNot Nothing) Then
-            Logger.Trace("StopDevicesDiscovery (canceling token)")
-            m_CancellationTokenSource.Cancel()
-         End If
+         SyncLock Me
+            If (m_CancellationTokenSource IsNot Nothing) Then
+               Logger.Trace("StopDevicesDiscovery (canceling token)")
+               m_CancellationTokenSource.Cancel()
+            End If
+         End SyncLock
 
          Logger.Trace("StopDevicesDiscovery (done)")
       End Sub
@@ -346,10 +348,12 @@ Namespace Model.Configuration.IP.MBus
 
          ' StopDevicesDiscovery and this method share one token source, so either one stops
          ' whichever discovery is running.
-         If (m_CancellationTokenSource IsNot Nothing) Then
-            Logger.Trace("StopPointsDiscovery (canceling token)")
-            m_CancellationTokenSource.Cancel()
-         End If
+         SyncLock Me
+            If (m_CancellationTokenSource IsNot Nothing) Then
+               Logger.Trace("StopPointsDiscovery (canceling token)")
+               m_CancellationTokenSource.Cancel()
+            End If
+         End SyncLock
 
          Logger.Trace("StopPointsDiscovery (done)")
       End Sub
