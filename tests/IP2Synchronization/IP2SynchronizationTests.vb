@@ -3,7 +3,7 @@ Imports Braretix.Gpl.Model.Configuration.IP2.Synchronization
 Imports Braretix.Network.Data
 Imports Braretix.Network.Data.Rest.Requests
 
-''' <summary>IP2 synchronization (034): the project's unit system written to the controller, and the change list trimmed of finished changes.</summary>
+''' <summary>IP2 synchronization (034): the project's unit system written to the controller, the change list trimmed of finished changes, and a hardware output's output mode read back from it.</summary>
 Public Class IP2SynchronizationTests
 
     <Fact>
@@ -28,6 +28,19 @@ Public Class IP2SynchronizationTests
         changes.RemoveCompleted()
 
         Assert.Equal({pending}, changes.ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub AHardwareOutputReadsItsOutputModeFromTheController()
+        Dim output As New Braretix.Gpl.Model.Configuration.IP2.IP2BacnetHardwareOutputResource(0)
+        Dim readers As New Braretix.Shared.ObjectRead.ObjectReaderResolver()
+        readers.RegisterObjectReader(output.GetType(), GetType(IP2HardwareOutputResourceHardwareIOJsonReader))
+
+        Braretix.Shared.Properties.ObjectJsonHelper.ReadFromJToken(output, Newtonsoft.Json.Linq.JObject.Parse("{""default-value"": 0, ""output-mode"": ""Duo12Vdc""}"), readers)
+        Assert.False(output.DuoUseTriac.Value)
+
+        Braretix.Shared.Properties.ObjectJsonHelper.ReadFromJToken(output, Newtonsoft.Json.Linq.JObject.Parse("{""default-value"": 0, ""output-mode"": ""Duo24Vac""}"), readers)
+        Assert.True(output.DuoUseTriac.Value)
     End Sub
 
 End Class
