@@ -662,7 +662,7 @@ Namespace Configuration.IP.SmartSense
                                     CreateAndRegisterAutoValue(name, valueHolder)
                                 End If
                             Else
-                                If GetValueHolderAutoValueRegistrationInfosIndex(valueHolder) = initValueHandlers(valueHolder).Index Then
+                                If initValueHandlers(valueHolder) IsNot Nothing AndAlso GetValueHolderAutoValueRegistrationInfosIndex(valueHolder) = initValueHandlers(valueHolder).Index Then
                                     TryRemoveAndUnregisterAutoValue(initValueHandlers(valueHolder).Index, valueHolder)
                                 End If
                             End If
