@@ -121,7 +121,7 @@ Partial Public Class SmartSenseSimpleConfigurationResource
     End Function
 
     Public Function GetTemperatureSetpointIncrementValue() As Single
-        Dim incrementStep As Integer = 0
+        Dim incrementStep As Double = 0
         ' Example: precision 2 and multiplier 5 give 0.01 * 5 = 0.05. A setting with no entry in
         ' the table gives 0.
         If _IncrementSteps.TryGetValue(Me.TemperatureSetpointIncrement.Value, incrementStep) Then
