@@ -72,4 +72,26 @@ Public Class ProjectPrintTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub PrintReportOfARowTallerThanAPageEnds()
+        ' A viewer's table whose first row wraps to more than a page, then one short row, printed as Print Report prints it.
+        Using grid As New DataGridView(), document As New PrintDocument() With {.PrintController = New PreviewPrintController()}
+            grid.Columns.Add("Name", "Name")
+            grid.Rows.Add(String.Join(" ", Enumerable.Repeat("Description", 2000)))
+            grid.Rows.Add("Last")
+            Dim table As New Reports.SubreportDataGridViewTable(grid) With {.Title = "Variables", .WrapText = True, .MaxColumnWidth = 300}
+            table.SelectedColumns.Add(0)
+            Dim report As New Reports.Report() With {.PrintDocument = document}
+            report.Subreports.Add(table)
+            Dim pages = 0
+            AddHandler document.PrintPage, Sub(sender, e)
+                                               pages += 1
+                                               If pages = 20 Then e.HasMorePages = False
+                                           End Sub
+            document.Print()
+            ' The title and header on the first page, the tall row cut to the second, the short row on the third.
+            Assert.Equal(3, pages)
+        End Using
+    End Sub
+
 End Class
