@@ -14,8 +14,8 @@ Public Class MultiStateValueConfiguration
             Dim tab As TabPage = tabMultiStateValue.TabPages.Item("tabpAlarms")
             If tab IsNot Nothing Then
                 ' Controls.Clear only detaches controls, so they are disposed here first.
-                For Each c As Control In tab.Controls
-                    c.Dispose()
+                For i As Integer = tab.Controls.Count - 1 To 0 Step -1
+                    tab.Controls(i).Dispose()
                 Next
                 tab.Controls.Clear()
                 tabMultiStateValue.TabPages.RemoveByKey("tabpAlarms")
