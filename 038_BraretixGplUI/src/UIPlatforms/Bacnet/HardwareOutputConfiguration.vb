@@ -389,8 +389,8 @@ Public Class HardwareOutputConfiguration
     Private Sub RemoveAlarmsTab()
         Dim alarmTab As TabPage = Me.tabHwOutput.TabPages("tabpAlarms")
         If alarmTab IsNot Nothing Then
-            For Each control As control In alarmTab.Controls
-                control.Dispose()
+            For i As Integer = alarmTab.Controls.Count - 1 To 0 Step -1
+                alarmTab.Controls(i).Dispose()
             Next
             alarmTab.Controls.Clear()
             Me.tabHwOutput.TabPages.RemoveByKey("tabpAlarms")
