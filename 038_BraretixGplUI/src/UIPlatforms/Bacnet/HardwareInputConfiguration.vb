@@ -1111,8 +1111,8 @@ Public Class HardwareInputConfiguration
         If alarmsTabPage IsNot Nothing Then
             ' The child controls are disposed here because clearing the collection only detaches
             ' them.
-            For Each ctl As Control In alarmsTabPage.Controls
-                ctl.Dispose()
+            For i As Integer = alarmsTabPage.Controls.Count - 1 To 0 Step -1
+                alarmsTabPage.Controls(i).Dispose()
             Next
             alarmsTabPage.Controls.Clear()
             Me.tabHwInput.TabPages.RemoveByKey("tabpAlarms")
