@@ -223,8 +223,8 @@ Public Class ShortStackHardwareInputViewModelConfiguration
    End Sub
 
    Private Sub OnSignalTypeChanged(ByVal sender As Object, ByVal e As PropertyValueChangedEventArgs)
-      ' The signal type only feeds the X header, and that header is refreshed only for Linear.
-      If Resource.SignalInterpretation.Value = InputSignalInterpretation.Linear Then
+      ' The signal type only feeds the X header, shown in both modes that show the signal table.
+      If Resource.SignalInterpretation.Value = InputSignalInterpretation.Linear OrElse Resource.SignalInterpretation.Value = InputSignalInterpretation.SetpointOffset Then
          RefreshSignalXLabel()
       End If
    End Sub
