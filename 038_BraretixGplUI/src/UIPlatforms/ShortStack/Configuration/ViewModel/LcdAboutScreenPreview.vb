@@ -166,7 +166,7 @@ Partial Public Class LcdAboutScreenPreview
           UpdateImagePreview()
         End Using
       Catch ex As OutOfMemoryException '.NET 1.1 BUG
-        Throw     '.NET 1.1 BUG
+        MessageBox.Show("The file can not be read. The file might be corrupted or be of an unsupported file format.", ApplicationInformation.ApplicationName, MessageBoxButtons.OK, MessageBoxIcon.Error)
       Catch ex As Exception
         MessageBox.Show("The file can not be read. The file might be corrupted or be of an unsupported file format.", ApplicationInformation.ApplicationName, MessageBoxButtons.OK, MessageBoxIcon.Error)
       End Try
