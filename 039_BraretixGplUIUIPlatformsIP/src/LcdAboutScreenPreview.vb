@@ -193,10 +193,6 @@ Public Class LcdAboutScreenPreview
                     Me.UpdateImagePreview()
 
                 End Using
-            Catch ex As OutOfMemoryException
-
-                ' Out of memory is rethrown rather than reported as an unreadable file.
-                Throw
             Catch ex As Exception
 
                 Windows.Forms.MessageBox.Show("The file can not be read. The file might be corrupted or be of an unsupported file format.", Braretix.Shared.Runtime.ApplicationInformation.ApplicationName, Windows.Forms.MessageBoxButtons.OK, Windows.Forms.MessageBoxIcon.Error)
