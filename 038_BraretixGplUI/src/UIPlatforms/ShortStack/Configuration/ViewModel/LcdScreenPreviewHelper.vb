@@ -5,7 +5,14 @@ Namespace UIPlatforms.ShortStack.Configuration.ViewModel
 Public NotInheritable Class LcdScreenPreviewHelper
 
     Public Shared Sub UpdateScreenPreview(ByVal textLines As [Shared].Collections.PowerList(Of CommonLcdScreenTextLineInfo), ByVal previewContainer As Control, ByVal previewAreaHeight As Integer)
+        Dim oldControls(previewContainer.Controls.Count - 1) As Control
+        previewContainer.Controls.CopyTo(oldControls, 0)
         previewContainer.Controls.Clear()
+        For Each oldControl As Control In oldControls
+            Dim oldFont As Font = oldControl.Font
+            oldControl.Dispose()
+            oldFont.Dispose()
+        Next
         For i As Integer = 0 To textLines.Count - 1
             Dim textLine As CommonLcdScreenTextLineInfo = textLines(i)
             Dim linePreview As New Label
