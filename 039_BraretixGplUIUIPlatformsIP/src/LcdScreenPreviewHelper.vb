@@ -3,7 +3,14 @@ Imports Braretix.Gpl.Model.Configuration.IP
 
 Public NotInheritable Class LcdScreenPreviewHelper
     Public Shared Sub UpdateScreenPreview(ByVal textLines As PowerList(Of LcdScreenTextLineInfo), ByVal previewContainer As Control, ByVal previewAreaHeight As Integer)
+        Dim oldControls(previewContainer.Controls.Count - 1) As Control
+        previewContainer.Controls.CopyTo(oldControls, 0)
         previewContainer.Controls.Clear()
+        For Each oldControl As Control In oldControls
+            Dim oldFont As Font = oldControl.Font
+            oldControl.Dispose()
+            oldFont.Dispose()
+        Next
 
         ' The container was cleared, so the label for a line sits at Controls(index), and each
         ' label stacks under the previous one.
