@@ -32,6 +32,7 @@ Namespace UIPlatforms.ShortStack.FirmwareUpgrade
         Private m_NumberOfTicksDuration As Integer
         Private m_LastTotalRemainingTimeComputed As TimeSpan
         Private m_FirmwareFile As FirmwareFile
+        Private m_ReportedDeviceName As String
         ''' <summary>
         ''' 10,000,000 ticks is one second. It is used as the block time until the first progress
         ''' report replaces it.
@@ -229,6 +230,7 @@ Namespace UIPlatforms.ShortStack.FirmwareUpgrade
         End Sub
 
         Private Sub bgWorker_ReportProgress(sender As Object, e As System.ComponentModel.ProgressChangedEventArgs) Handles bgWorker.ProgressChanged
+            m_ReportedDeviceName = CStr(e.UserState)
             UpdateDeviceProgress(e.ProgressPercentage)
         End Sub
 
@@ -248,7 +250,7 @@ Namespace UIPlatforms.ShortStack.FirmwareUpgrade
             UpdateProgressBar(prgCurrentDevice, lblDevicePercent, deviceProgress, 1000)
             UpdateBlockEstimate()
             UpdateDuration()
-            lblCurrentDeviceName.Text = m_CurrentDevice.Name
+            lblCurrentDeviceName.Text = m_ReportedDeviceName
             lblCurrentDeviceName.Refresh()
         End Sub
 
@@ -268,11 +270,13 @@ Namespace UIPlatforms.ShortStack.FirmwareUpgrade
             ' has just taken.
             m_LastTicksDurationComputed = DateTime.Now.Subtract(m_DeviceUpgradeStartDate).Ticks
             ' The count stops at TicksDurationRecordSize, so once full, every new sample goes into
-            ' the last slot.
+            ' the last slot and the samples shift down to keep the latest ones.
             m_TicksDurationComputedRecord(m_NumberOfTicksDuration) = m_LastTicksDurationComputed
 
             If m_NumberOfTicksDuration < TicksDurationRecordSize Then
                 m_NumberOfTicksDuration += 1
+            Else
+                Array.Copy(m_TicksDurationComputedRecord, 1, m_TicksDurationComputedRecord, 0, TicksDurationRecordSize)
             End If
 
             Dim sumOfTicksDuration As Long
@@ -350,7 +354,7 @@ Namespace UIPlatforms.ShortStack.FirmwareUpgrade
                         ' Finally also runs on Return and Throw. Progress is reported for a failed
                         ' block but not once cancellation is pending.
                         If Not bgWorker.CancellationPending Then
-                            bgWorker.ReportProgress(indexBlock + 1)
+                            bgWorker.ReportProgress(indexBlock + 1, m_CurrentDevice.Name)
                         End If
                     End Try
                 Next
