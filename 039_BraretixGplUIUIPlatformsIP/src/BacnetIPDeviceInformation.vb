@@ -93,11 +93,10 @@ Partial Public Class BacnetIPDeviceInformation
 			Me.m_ImageList.Images.AddRange(newImages.ToArray)
 			Me.m_ImageList.Images.SetKeyName(0, "DeviceOnline")
 			Me.m_ImageList.Images.SetKeyName(1, "DeviceNotCommissionned")
-
-			' The replaced bitmaps are disposed only after the labels and the ImageList point at
-			' the new ones.
-			Braretix.Shared.Runtime.CustomizablePropertyManager.DisposeImages(m_ImageList.ToArray)
 		End If
+		' The replaced bitmaps are disposed only after the labels and the ImageList point at
+		' the new ones.
+		Braretix.Shared.Runtime.CustomizablePropertyManager.DisposeImages(m_ImageList.ToArray)
 	End Sub
 
 	Private Sub ShowOfflineInformation()
