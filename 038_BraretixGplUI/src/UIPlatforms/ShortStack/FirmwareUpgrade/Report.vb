@@ -10,7 +10,7 @@ Namespace UIPlatforms.ShortStack.FirmwareUpgrade
 
         Private m_Wizard As WizardManager
         ''' <summary>
-        ''' Filled in step with the grid rows, so a row index is also an index into this list.
+        ''' Holds the results in the order the wizard gave them.
         ''' </summary>
         Private m_UpdateInfoCollection As List(Of UpgradeFirmwareResults) = New List(Of UpgradeFirmwareResults)
         Private m_PageMapIcon As System.Drawing.Image
@@ -76,7 +76,8 @@ Namespace UIPlatforms.ShortStack.FirmwareUpgrade
             For Each updateInfo As UpgradeFirmwareResults In m_Wizard.GetData(Of UpgradeFirmwareWizardData).DeviceUpdateInfo
                 m_UpdateInfoCollection.Add(updateInfo)
                 ' DeviceStatus is used as an image index, so it must map to a loaded image.
-                dgView.Rows.Add(updateInfo.DevicePath, imgObjects.Images.Item(updateInfo.DeviceStatus), updateInfo.StatusDescription, "Details")
+                Dim rowIndex As Integer = dgView.Rows.Add(updateInfo.DevicePath, imgObjects.Images.Item(updateInfo.DeviceStatus), updateInfo.StatusDescription, "Details")
+                dgView.Rows(rowIndex).Tag = updateInfo
             Next
             ' Once results are displayed, Cancel and Previous are blocked.
             m_Wizard.Finish()
@@ -86,7 +87,8 @@ Namespace UIPlatforms.ShortStack.FirmwareUpgrade
         Private Sub dgView_CellContentClick(ByVal sender As System.Object, ByVal e As System.Windows.Forms.DataGridViewCellEventArgs) Handles dgView.CellContentClick
             ' Column 3 is the Details link column. A row index of -1 is the header row.
             If e.ColumnIndex = 3 AndAlso e.RowIndex >= 0 Then
-                Dim updateResult As UpgradeFirmwareResults = m_UpdateInfoCollection(e.RowIndex)
+                ' Each row carries its own result, so a sorted grid opens the right device.
+                Dim updateResult As UpgradeFirmwareResults = DirectCast(dgView.Rows(e.RowIndex).Tag, UpgradeFirmwareResults)
                 ' The dialog is modal and is disposed when it closes.
                 Using upgradeResults As UpgradeResultDisplay = New UpgradeResultDisplay
                     upgradeResults.UpgradeDeviceResult = updateResult
