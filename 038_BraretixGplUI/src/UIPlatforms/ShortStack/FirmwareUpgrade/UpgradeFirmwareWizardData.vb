@@ -101,19 +101,19 @@ Namespace UIPlatforms.ShortStack.FirmwareUpgrade
             builder.Remove((builder.Length - 1), 1)
             builder.Append(System.Environment.NewLine)
             For Each UpgradeResult As UpgradeFirmwareResults In m_DeviceUpdateInfo
-                builder.Append(UpgradeResult.DevicePath)
+                builder.Append(QuoteCsvField(UpgradeResult.DevicePath))
                 builder.Append(System.Globalization.CultureInfo.CurrentCulture.TextInfo.ListSeparator)
-                builder.Append(UpgradeResult.DeviceName)
+                builder.Append(QuoteCsvField(UpgradeResult.DeviceName))
                 builder.Append(System.Globalization.CultureInfo.CurrentCulture.TextInfo.ListSeparator)
                 ' Writes the status name rather than its number. A value with no name appends
                 ' nothing and leaves the column empty.
                 builder.Append([Enum].GetName(GetType(UpgradeStatus), UpgradeResult.DeviceStatus))
                 builder.Append(System.Globalization.CultureInfo.CurrentCulture.TextInfo.ListSeparator)
-                builder.Append(UpgradeResult.StatusDescription)
+                builder.Append(QuoteCsvField(UpgradeResult.StatusDescription))
                 builder.Append(System.Globalization.CultureInfo.CurrentCulture.TextInfo.ListSeparator)
                 ' Null and empty both become "N/A", so the column always has text.
                 If Not String.IsNullOrEmpty(UpgradeResult.AdditionnalInfo) Then
-                    builder.Append(UpgradeResult.AdditionnalInfo)
+                    builder.Append(QuoteCsvField(UpgradeResult.AdditionnalInfo))
                 Else
                     builder.Append("N/A")
                 End If
@@ -151,6 +151,14 @@ Namespace UIPlatforms.ShortStack.FirmwareUpgrade
                 ErrorManager.LogError(ex)
             End Try
         End Sub
+
+        Private Shared Function QuoteCsvField(value As String) As String
+            If value Is Nothing Then Return String.Empty
+            If value.Contains(System.Globalization.CultureInfo.CurrentCulture.TextInfo.ListSeparator) OrElse value.Contains("""") OrElse value.Contains(vbCr) OrElse value.Contains(vbLf) Then
+                Return """" & value.Replace("""", """""") & """"
+            End If
+            Return value
+        End Function
 
     End Class
 
