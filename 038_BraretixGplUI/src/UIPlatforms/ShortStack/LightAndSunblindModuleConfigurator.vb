@@ -100,6 +100,7 @@ Public Class LightAndSunblindModuleConfigurator
         ' enumerating it would change it mid-loop.
         For Each c As Control In controlsToDelete
             oflpLightAndSunblindModule.Controls.Remove(c)
+            c.Dispose()
         Next
 
     End Sub
