@@ -333,7 +333,9 @@ Partial Public Class LookupTableConfiguration
 
             ' At least 2 rows always remain.
             If m_PanelNumberOfRows > 2 Then
-                pepValues.Controls.Remove(pepValues.Controls(pepValues.Controls.Count - 1))
+                Dim removedControl As Control = pepValues.Controls(pepValues.Controls.Count - 1)
+                pepValues.Controls.Remove(removedControl)
+                removedControl.Dispose()
                 If m_OutputEditors.Count > 0 Then
                     m_OutputEditors.RemoveAt(m_OutputEditors.Count - 1)
                 End If
@@ -341,8 +343,12 @@ Partial Public Class LookupTableConfiguration
                 ' editor. Its handler must be detached before that editor is removed, and the
                 ' label goes last.
                 RemoveHandler DirectCast(pepValues.Controls(pepValues.Controls.Count - 1), NumericPropertyEditor).BoundProperty.ValueChanged, AddressOf OnValidation
-                pepValues.Controls.Remove(pepValues.Controls(pepValues.Controls.Count - 1))
-                pepValues.Controls.Remove(pepValues.Controls(pepValues.Controls.Count - 1))
+                removedControl = pepValues.Controls(pepValues.Controls.Count - 1)
+                pepValues.Controls.Remove(removedControl)
+                removedControl.Dispose()
+                removedControl = pepValues.Controls(pepValues.Controls.Count - 1)
+                pepValues.Controls.Remove(removedControl)
+                removedControl.Dispose()
                 m_InputEditors.RemoveAt(m_InputEditors.Count - 1)
                 m_PanelNumberOfRows -= 1
             End If
