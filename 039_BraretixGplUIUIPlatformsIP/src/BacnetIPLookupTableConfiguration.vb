@@ -393,7 +393,9 @@ Public Class BacnetIPLookupTableConfiguration
         For i As Integer = 0 To quantity - 1
             ' Never fewer than two rows; further removals are skipped.
             If m_PanelNumberOfRows > 2 Then
-                pepValues.Controls.Remove(pepValues.Controls(pepValues.Controls.Count - 1))
+                Dim removedControl As Control = pepValues.Controls(pepValues.Controls.Count - 1)
+                pepValues.Controls.Remove(removedControl)
+                removedControl.Dispose()
                 ' In state text mode no output editors exist, so this list may be empty.
                 If m_OutputEditors.Count > 0 Then
                     m_OutputEditors.RemoveAt(m_OutputEditors.Count - 1)
@@ -404,8 +406,12 @@ Public Class BacnetIPLookupTableConfiguration
                 ' removed.
                 RemoveHandler CType(pepValues.Controls(pepValues.Controls.Count - 1), NumericPropertyEditor).BoundProperty.ValueChanged, AddressOf OnValidation
 
-                pepValues.Controls.Remove(pepValues.Controls(pepValues.Controls.Count - 1))
-                pepValues.Controls.Remove(pepValues.Controls(pepValues.Controls.Count - 1))
+                removedControl = pepValues.Controls(pepValues.Controls.Count - 1)
+                pepValues.Controls.Remove(removedControl)
+                removedControl.Dispose()
+                removedControl = pepValues.Controls(pepValues.Controls.Count - 1)
+                pepValues.Controls.Remove(removedControl)
+                removedControl.Dispose()
                 m_InputEditors.RemoveAt(m_InputEditors.Count - 1)
 
                 m_PanelNumberOfRows -= 1
