@@ -281,12 +281,12 @@ Namespace UIPlatforms.ShortStack
                     MessageBox.Show("The object name cannot be empty.", ApplicationInformation.ApplicationName, MessageBoxButtons.OK, MessageBoxIcon.Error)
                     e.TreeNode.Text = CType(e.TreeNode.Tag, ISmartVueEntity).Name.Value
                 Else
-                    ' Names are compared ignoring case, so renaming "Fan" to "FAN" counts as
-                    ' unchanged and skips both the uniqueness check and the store.
-                    If String.Equals(e.TreeNode.Text, CType(e.TreeNode.Tag, ISmartVueEntity).Name.Value, StringComparison.InvariantCultureIgnoreCase) = False Then
+                    ' A rename that only changes the case, "Fan" to "FAN", skips the uniqueness
+                    ' check but is stored.
+                    If String.Equals(e.TreeNode.Text, CType(e.TreeNode.Tag, ISmartVueEntity).Name.Value, StringComparison.Ordinal) = False Then
                         ' When the name is empty or already in use, the node text is reset to the
                         ' entity's current name.
-                        If CType(e.TreeNode.Tag, ISmartVueEntity).NameAlreadyExist(e.TreeNode.Text) = True Then
+                        If String.Equals(e.TreeNode.Text, CType(e.TreeNode.Tag, ISmartVueEntity).Name.Value, StringComparison.InvariantCultureIgnoreCase) = False AndAlso CType(e.TreeNode.Tag, ISmartVueEntity).NameAlreadyExist(e.TreeNode.Text) = True Then
                             MessageBox.Show(String.Format("The object name '{0}' is already in use.", e.TreeNode.Text), ApplicationInformation.ApplicationName, MessageBoxButtons.OK, MessageBoxIcon.Error)
                             e.TreeNode.Text = CType(e.TreeNode.Tag, ISmartVueEntity).Name.Value
                         Else
