@@ -245,11 +245,10 @@ Partial Public Class IPSmartVueSceneConfigurator
                 'Put back the last name
                 e.TreeNode.Text = CType(e.TreeNode.Tag, ISmartVueEntity).Name.Value
             Else
-                ' The comparison ignores case, so a rename that only changes casing counts as
-                ' unchanged. The entity keeps its old name while the node shows the new text.
-                If Not String.Equals(e.TreeNode.Text, CType(e.TreeNode.Tag, ISmartVueEntity).Name.Value, StringComparison.InvariantCultureIgnoreCase) Then
+                ' A rename that only changes casing skips the uniqueness check but is stored.
+                If Not String.Equals(e.TreeNode.Text, CType(e.TreeNode.Tag, ISmartVueEntity).Name.Value, StringComparison.Ordinal) Then
                     'New name entered, check if valid
-                    If CType(e.TreeNode.Tag, ISmartVueEntity).NameAlreadyExist(e.TreeNode.Text) Then
+                    If Not String.Equals(e.TreeNode.Text, CType(e.TreeNode.Tag, ISmartVueEntity).Name.Value, StringComparison.InvariantCultureIgnoreCase) AndAlso CType(e.TreeNode.Tag, ISmartVueEntity).NameAlreadyExist(e.TreeNode.Text) Then
                         'The name was not valid, put back the last name
                         MessageBox.Show(String.Format("The object name '{0}' is already in use.", e.TreeNode.Text), ApplicationInformation.ApplicationName, MessageBoxButtons.OK, MessageBoxIcon.Error)
                         e.TreeNode.Text = CType(e.TreeNode.Tag, ISmartVueEntity).Name.Value
