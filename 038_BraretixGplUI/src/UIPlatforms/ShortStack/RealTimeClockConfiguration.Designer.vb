@@ -77,11 +77,11 @@ Partial Class RealTimeClockConfiguration
         '
         'btnCancel
         '
-        Me.btnCancel.Location = New System.Drawing.Point(1503, 3)
+        Me.btnCancel.Location = New System.Drawing.Point(532, 3)
         '
         'btnOK
         '
-        Me.btnOK.Location = New System.Drawing.Point(1422, 3)
+        Me.btnOK.Location = New System.Drawing.Point(451, 3)
         '
         'grpDstOptions
         '
