@@ -122,6 +122,24 @@ Public Class BacnetControllerTests
             End Sub)
     End Sub
 
+    <Fact>
+    Public Sub AFirmwareUpgradeReportSavedToFileKeepsAnAdditionalInfoOfTwoLinesInItsColumn()
+        Dim data As New FirmwareUpgrade.UpgradeFirmwareWizardData()
+        Dim result As New FirmwareUpgrade.UpgradeFirmwareResults(Nothing, "Station/Controller1", "Controller1", Date.Now)
+        ' The note an extension module's upgrade leaves.
+        result.AdditionnalInfo = "The IO Module upgrade file is stored on the Controller1." & Environment.NewLine &
+            "Only when the IO Module is connected to the Controller1 is it upgraded with this file."
+        data.DeviceUpdateInfo.Add(result)
+        Dim path = IO.Path.GetTempFileName()
+        Try
+            data.SaveUpgradeResultsToFile(path)
+            Dim separator = Globalization.CultureInfo.CurrentCulture.TextInfo.ListSeparator
+            Assert.Contains(separator & """" & result.AdditionnalInfo & """" & separator, IO.File.ReadAllText(path))
+        Finally
+            IO.File.Delete(path)
+        End Try
+    End Sub
+
     Private Shared Function Find(Of T As Class)(objects As IEnumerable(Of Braretix.Network.Win.ObjectTree.IDisplayableObject), match As Func(Of T, Boolean)) As T
         For Each obj In objects
             Dim candidate = TryCast(obj, T)
