@@ -115,6 +115,7 @@ Namespace UIPlatforms.Bacnet.Configuration.ViewModel
                     ' property unchanged and shows an error on the editor instead.
                     If Instance > 0 Then
                         prop.Value = Instance
+                        m_RecipientEditor.CustomError = String.Empty
                     Else
                         m_RecipientEditor.CustomError = String.Format("Invalid device instance ({0})", Instance)
                     End If
