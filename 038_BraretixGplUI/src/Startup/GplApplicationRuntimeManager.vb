@@ -187,10 +187,10 @@ Namespace Startup
                                     $"{configEx.Message}{Environment.NewLine}{Environment.NewLine}The corrupt config file is backed up as '{Path.GetFileName(configEx.Filename) & ".bad"}' and the application will restart now.",
                                     "User.Config")
                                 ' The new process starts with the config file moved aside and
-                                ' falls back to default settings. Exit Sub keeps the other message
-                                ' from showing as well.
+                                ' falls back to default settings. Environment.Exit ends this
+                                ' process so that only the new one runs.
                                 Application.Restart()
-                                Exit Sub
+                                Environment.Exit(0)
                             End If
                         Catch ex2 As Exception
                         End Try
@@ -199,7 +199,7 @@ Namespace Startup
                     ' The file name is appended only when the exception message does not already
                     ' contain it.
                     MessageBox.Show(
-                        $"{configEx.Message}{If(configEx.Message.Contains(configEx.Filename), "", ":" + configEx.Filename)}{Environment.NewLine}{Environment.NewLine}The config file may be corrupt. If so, replace or delete the file and re-run the application.",
+                        $"{configEx.Message}{If(String.IsNullOrEmpty(configEx.Filename) OrElse configEx.Message.Contains(configEx.Filename), "", ":" + configEx.Filename)}{Environment.NewLine}{Environment.NewLine}The config file may be corrupt. If so, replace or delete the file and re-run the application.",
                         "User.Config")
                     Exit Sub
                 End Try
