@@ -55,6 +55,37 @@ Public Class GfxSheetTests
     End Sub
 
     <Fact>
+    Public Sub OneUndoTakesBackALinkMovedToAnotherBlock()
+        Using main As New Forms.Main()
+            Dim sheet As DrawingDocument = Nothing
+            Dim app = OpenSheet(main, sheet)
+            Dim controller = CType(app.ProjectManager.ActiveDocument, Documents.DrawingDocumentController)
+            Dim blocks = sheet.Shapes.OfType(Of Block)().ToArray()
+            Dim other As New Absolute() With {.Location = New Drawing.Point(384, 384)}
+            Dim deleted As New Absolute() With {.Location = New Drawing.Point(96, 384)}
+            sheet.Shapes.Add(other)
+            sheet.Shapes.Add(deleted)
+            Application.DoEvents()
+            controller.SelectedObjects = New Object() {deleted}
+            controller.DeleteSelectedObjects()
+
+            ' The link's input end dragged from the target onto the other block, as the sheet's editor reports it.
+            Dim edit = CType(controller.View.GetType().GetProperty("editor", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(controller.View), Braretix.Gpl.Graphics.GraphEdit)
+            Dim manager = CType(GetType(Braretix.Gpl.Graphics.GraphEdit).GetProperty("GlobalManager", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(edit), Braretix.Gpl.Graphics.Edit.GlobalManager)
+            manager.RelinkItems.Clear()
+            manager.RelinkItems.Add(edit.Links(0))
+            GetType(Braretix.Gpl.Graphics.Edit.GlobalManager).GetMethod("ReconnectedLink", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(manager, {manager.GetInputPort(CType(blocks(1).InputPorts(0), IInputPort)), manager.GetInputPort(CType(other.InputPorts(0), IInputPort))})
+            Assert.Same(other, Assert.Single(blocks(0).OutgoingLinks).ToPort.Block)
+
+            app.UndoLastCommand()
+            Assert.Same(blocks(1), Assert.Single(blocks(0).OutgoingLinks).ToPort.Block)
+            app.UndoLastCommand()
+            Assert.Contains(deleted, sheet.Shapes)
+            Assert.Same(blocks(1), Assert.Single(blocks(0).OutgoingLinks).ToPort.Block)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub CopiedBlocksArePastedEveryTime()
         Dim runtime As ApplicationRuntimeManager = GplApplicationRuntimeManager.Instance
         Dim mainForm = GetType(ApplicationRuntimeManager).GetField("m_MainForm", BindingFlags.Instance Or BindingFlags.NonPublic)
