@@ -138,21 +138,13 @@ Namespace Lon.Lns
                 Array.Copy(someBytes, 0, bytes, bytes.Length - someBytes.Length, someBytes.Length)
             End If
 
-            Try
-                someBytes = Me.Value2
-            Catch some As Exception
-                Throw
-            End Try
+            someBytes = Me.Value2
             If Not someBytes Is Nothing Then
                 ReDim Preserve bytes(bytes.Length + someBytes.Length - 1)
                 Array.Copy(someBytes, 0, bytes, bytes.Length - someBytes.Length, someBytes.Length)
             End If
 
-            Try
-                someBytes = Me.Value3
-            Catch some As Exception
-                Throw
-            End Try
+            someBytes = Me.Value3
             If Not someBytes Is Nothing Then
                 ReDim Preserve bytes(bytes.Length + someBytes.Length - 1)
                 Array.Copy(someBytes, 0, bytes, bytes.Length - someBytes.Length, someBytes.Length)

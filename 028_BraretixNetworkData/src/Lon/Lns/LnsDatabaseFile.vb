@@ -156,21 +156,13 @@ Namespace Lon.Lns
                 Array.Copy(value, 0, result, result.Length - value.Length, value.Length)
             End If
 
-            Try
-                value = Value2
-            Catch ex As Exception
-                Throw
-            End Try
+            value = Value2
             If value IsNot Nothing Then
                 ReDim Preserve result(result.Length + value.Length - 1)
                 Array.Copy(value, 0, result, result.Length - value.Length, value.Length)
             End If
 
-            Try
-                value = Value3
-            Catch ex As Exception
-                Throw
-            End Try
+            value = Value3
             If value IsNot Nothing Then
                 ReDim Preserve result(result.Length + value.Length - 1)
                 Array.Copy(value, 0, result, result.Length - value.Length, value.Length)
