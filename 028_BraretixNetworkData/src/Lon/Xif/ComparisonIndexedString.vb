@@ -60,14 +60,10 @@ Namespace Lon.Xif
             ' Non-public instance properties are found too, and the name match is case-sensitive.
             ' A missing property throws here and the error is passed on to the caller. A property
             ' whose value is Nothing is compared as a null string, which sorts before any text.
-            Try
-                Dim value1 As Object = obj1.GetType.InvokeMember(propertyName, flags, Nothing, obj1, Nothing)
-                Dim value2 As Object = obj2.GetType.InvokeMember(propertyName, flags, Nothing, obj2, Nothing)
-                obj1Property = If(value1 Is Nothing, Nothing, value1.ToString)
-                obj2Property = If(value2 Is Nothing, Nothing, value2.ToString)
-            Catch ex As Exception
-                Throw
-            End Try
+            Dim value1 As Object = obj1.GetType.InvokeMember(propertyName, flags, Nothing, obj1, Nothing)
+            Dim value2 As Object = obj2.GetType.InvokeMember(propertyName, flags, Nothing, obj2, Nothing)
+            obj1Property = If(value1 Is Nothing, Nothing, value1.ToString)
+            obj2Property = If(value2 Is Nothing, Nothing, value2.ToString)
 
             ' The comparison is culture-sensitive and case-sensitive.
             Return String.Compare(obj1Property, obj2Property)
