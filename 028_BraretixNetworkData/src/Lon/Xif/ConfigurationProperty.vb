@@ -1150,12 +1150,7 @@ Namespace Lon.Xif
                 Me.ConfigurationProperties(0).WriteDefaultValues(values)
             Else
                 Try
-                    If TypeOf Me Is TableConfigurationProperty Then
-                        Array.Copy(Me.DefaultValues, 0, values, Me.Offset, Me.DefaultValues.Length)
-                    Else
-                        Array.Copy(Me.DefaultValues, 0, values, Me.Offset, Me.DefaultValues.Length)
-
-                    End If
+                    Array.Copy(Me.DefaultValues, 0, values, Me.Offset, Me.DefaultValues.Length)
                 Catch e As Exception
                     Console.WriteLine(e.ToString())
                     Throw
