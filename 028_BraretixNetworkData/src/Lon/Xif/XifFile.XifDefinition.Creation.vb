@@ -112,10 +112,10 @@ Namespace Lon.Xif
             End If
             ' The text is wrapped into lines by the helper and ends with a line break. Empty text
             ' becomes "*".
-            If Not String.IsNullOrEmpty(definition) Then _
-                definition = Tools.ConvertToMultipleLinesBySixtyCharacters(definition) & Environment.NewLine
             If String.IsNullOrEmpty(definition) Then
                 definition = "*"
+            Else
+                definition = Tools.ConvertToMultipleLinesBySixtyCharacters(definition) & Environment.NewLine
             End If
             Return definition
         End Function
