@@ -164,8 +164,7 @@ Namespace Lon.Lns.Plugin
                 Dim info As LonMarkObjectCommandInfo = plugin.Commands.LonMarkObjectCommands(0)
                 Try
                     For Each obj As LnsLonMarkObject In template.LonMarkObjects
-                        For Each cmd As LonMarkObjectCommandInfo In plugin.Commands.LonMarkObjectCommands
-                            info = cmd
+                        For Each info In plugin.Commands.LonMarkObjectCommands
                             If info.ConditionMatchs(obj) Then
                                 Using [interface] As New CommandAgent(obj)
                                     ' Overwritten for each matching object, so it always names the
