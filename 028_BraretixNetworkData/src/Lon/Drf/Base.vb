@@ -274,11 +274,11 @@ Public Class RawValueHolder
     End Sub
 
     ''' <summary>
-    ''' When leftPadded, the value is right-aligned: the rightmost bytes are kept, and when signed any added
-    ''' leading bytes copy the sign of the first copied byte, else they are zero. For example, signed {&amp;H80, &amp;H01} at
-    ''' size 4 becomes {&amp;HFF, &amp;HFF, &amp;H80, &amp;H01}, and {1, 2, 3} at size 2 becomes {2,
-    ''' 3}. Otherwise the bytes are left-aligned and zero-padded or truncated at the end. Size 0
-    ''' returns an empty array.
+    ''' When leftPadded, the value is right-aligned: the rightmost bytes are kept, and when signed
+    ''' any added leading bytes copy the sign of the first copied byte, else they are zero. For
+    ''' example, signed {&amp;H80, &amp;H01} at size 4 becomes {&amp;HFF, &amp;HFF, &amp;H80,
+    ''' &amp;H01}, and {1, 2, 3} at size 2 becomes {2, 3}. Otherwise the bytes are left-aligned and
+    ''' zero-padded or truncated at the end. Size 0 returns an empty array.
     ''' </summary>
     Public Shared Function GetRawValueOfSize(ByVal rawValue() As Byte, ByVal size As Integer, ByVal leftPadded As Boolean, ByVal signed As Boolean) As Byte()
         If rawValue Is Nothing Then rawValue = New Byte() {}
