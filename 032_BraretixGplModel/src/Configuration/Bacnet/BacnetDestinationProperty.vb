@@ -248,11 +248,7 @@ Namespace Configuration.Bacnet
                     ' The full 32-bit object identifier (Device type plus instance) is written.
                     ' SetBinaryData strips it back to the instance.
                     Dim id As New ObjectIdentifier(ObjectType.Device, CInt(Me.DeviceObjectInstance.Value))
-                    Dim idBytes As Byte() = BitConverter.GetBytes(id.ToUInt32())
-                    If BitConverter.IsLittleEndian = (endianness = Braretix.Shared.Tools.Endianness.BigEndian) Then
-                        Array.Reverse(idBytes)
-                    End If
-                    Me.DeviceObjectInstance.SetBinaryData(idBytes, endianness, False)
+                    Me.DeviceObjectInstance.SetBinaryData(Braretix.Shared.Tools.BinaryConverter.GetBytes(id.ToUInt32(), 4, endianness), endianness, False)
 
                 ' Address is emitted as stored.
                 Case BacnetRecipientType.Address
