@@ -132,7 +132,7 @@ Namespace Compatibility
                                     New MissingReferenceInfo(
                                         typeName,
                                         assemblyName,
-                                        If(innerException.FileName.Contains(","), innerException.FileName.Substring(0, innerException.FileName.IndexOf(",")), innerException.FileName)
+                                        innerException.FileName.Split(","c)(0)
                                     )
                             Else
 
