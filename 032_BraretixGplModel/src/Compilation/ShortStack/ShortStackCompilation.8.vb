@@ -305,10 +305,6 @@ Namespace Compilation.ShortStack
               ' different exception type here than the plain Exception thrown for an unknown port
               ' on the input variable.
               Throw New NotImplementedException(String.Format("Port {0} is not supported.", port.DisplayName))
-
-              ' Should not happen, pass it on to the caller
-            Catch exp As Exception
-              Throw
             End Try
 
         End Select
