@@ -57,7 +57,7 @@ Namespace Configuration.Bacnet.ViewModel
                 enumValue = Convert.ToUInt32(modelProp.Value)
             Catch ex As Exception
             End Try
-            viewProp.FastSetValue(BacnetFaultAndAlarmStatesHelper.FormatEnumStateNames(DirectCast(DirectCast(ModelObject, BacnetAlarmParametersProperty).Owner, IEnumerationResource).Enumeration, CUInt(enumValue)))
+            viewProp.FastSetValue(BacnetFaultAndAlarmStatesHelper.FormatEnumStateNames(DirectCast(DirectCast(ModelObject, BacnetAlarmParametersProperty).Owner, IEnumerationResource).Enumeration, enumValue))
         End Sub
         ''' <summary>
         ''' Parses the shown names back into bits, using the same owner enumeration as the
