@@ -836,14 +836,13 @@ Namespace Configuration.NeuronChip
         targetResource.BuildConfiguration(False)
 
         ' temp. control outputs
-        Dim sourceRel As List(Of ResourceRelationship) = GetRelationsAsSource(GetType(NeuronChipSmartSensorOutputResource))
         Dim targetRel As List(Of ResourceRelationship) = targetResource.GetRelationsAsSource(GetType(NeuronChipSmartSensorOutputResource))
         ' Output resources are paired by output type; a target output with no source output of the
         ' same type is left as it is.
         For i = 0 To targetRel.Count - 1
           Dim sourceOutput As NeuronChipSmartSensorOutputResource = GetSmartSensorOutputResource(CType(targetRel(i).ToResource, NeuronChipSmartSensorOutputResource).OutputType)
           If sourceOutput IsNot Nothing Then
-            CType(sourceOutput, ConfigurableResource).CopyTo(CType(targetRel(i).ToResource, ConfigurableResource))
+            sourceOutput.CopyTo(CType(targetRel(i).ToResource, ConfigurableResource))
           End If
         Next
       End If
