@@ -211,7 +211,6 @@ Namespace Debug.NeuronChip
                 If m_Active Then
                     m_KeepAliveTimer.Start()
                     m_Paused = False
-                    m_Active = True
                 End If
             End If
         End Sub

@@ -267,7 +267,6 @@ Namespace Debug.ShortStack
                     m_KeepAliveTimer.Start()
 
                     m_Paused = False
-                    m_Active = True
                 End If
             End If
         End Sub
