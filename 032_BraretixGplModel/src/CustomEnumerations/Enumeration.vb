@@ -343,10 +343,13 @@ Namespace CustomEnumerations
             patternEnum += "((?<EnumKey>[^\(\¤)]*)¤)?"
             patternEnum += "(?<EnumName>[^\(\)]*)\("
 
+            ' A member value is a decimal number with an optional exponent, Infinity or NaN.
+            Dim patternNumber As String = "(?:-?\d*\.?\d*(?:E[+-]?\d+)?|-?Infinity|NaN)"
+
             ' Each Range capture has exactly one RangeStart, RangeEnd and RangeText capture, and
             ' each Fixed capture one Value and Text. The same index therefore walks them in step.
-            patternEnum += "((?<Member>(?<Range>\s*s=(?<RangeStart>(?:-?\d*\.?\d*(?:E[+-]?\d+)?|-?Infinity|NaN))\s*,\s*e=(?<RangeEnd>(?:-?\d*\.?\d*(?:E[+-]?\d+)?|-?Infinity|NaN))\s*,\s*t=(?<RangeText>[^\|\)]*))" + _
-                           "|(?<Fixed>\s*v=(?<Value>(?:-?\d*\.?\d*(?:E[+-]?\d+)?|-?Infinity|NaN))\s*,\s*t=(?<Text>[^\|\)]*)))(\||\)))*"
+            patternEnum += "((?<Member>(?<Range>\s*s=(?<RangeStart>" + patternNumber + ")\s*,\s*e=(?<RangeEnd>" + patternNumber + ")\s*,\s*t=(?<RangeText>[^\|\)]*))" + _
+                           "|(?<Fixed>\s*v=(?<Value>" + patternNumber + ")\s*,\s*t=(?<Text>[^\|\)]*)))(\||\)))*"
 
             Try
 
