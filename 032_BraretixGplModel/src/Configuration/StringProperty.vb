@@ -26,13 +26,7 @@ Namespace Configuration
             Get
                 If Me.m_NumberOfCharacters = -1 Then
                     ' In variable mode the size follows the current text length in encoded bytes.
-                    If String.IsNullOrEmpty(Me.m_Value) Then
-                        Return 0
-                    ElseIf Me.m_Encoding = CharacterEncoding.UTF8 Then
-                        Return System.Text.Encoding.UTF8.GetByteCount(Me.m_Value)
-                    Else
-                        Return System.Text.Encoding.ASCII.GetByteCount(Me.m_Value)
-                    End If
+                    Return Me.GetBinaryData(Endianness.LittleEndian).Length
                 Else
                     Return Me.m_NumberOfCharacters
                 End If
