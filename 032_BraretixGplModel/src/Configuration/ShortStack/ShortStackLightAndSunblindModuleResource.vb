@@ -349,7 +349,8 @@ Namespace Configuration.ShortStack
 
             For Each tempModule As ShortStackLightAndSunblindModuleResource In Me.ResourceManager.GetResources(Of ShortStackLightAndSunblindModuleResource)(True)
                 Dim tempModuleInfo As LightAndSunblindModuleInfo = LightAndSunblindModuleManager.GetLightAndSunblindModule(CInt(tempModule.ModuleIdentifier.Value))
-                ' An unknown identifier builds no children; an incompatible model builds them from the fallback -1.
+                ' Outputs are counted as AssignLightAndSunblindResources builds them: nothing for an
+                ' unknown identifier, and those of the fallback -1 for an incompatible model.
                 If tempModuleInfo Is Nothing Then Continue For
                 If tempModuleInfo.IsPlatformCompatible(Me.DevicePlatform) = False Then tempModuleInfo = LightAndSunblindModuleManager.GetLightAndSunblindModule(-1)
 
