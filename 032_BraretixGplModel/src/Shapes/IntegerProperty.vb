@@ -18,7 +18,8 @@ Namespace Shapes
         Public Overrides ReadOnly Property CanBeSerialized() As Boolean
             Get
                 ' A value equal to both the default and the value the property was constructed
-                ' with is not written. After loading, the property keeps the value it was constructed with.
+                ' with is not written. After loading, the property keeps the value it was
+                ' constructed with.
                 Return Me.Value <> m_DefaultValue OrElse (m_InitialValue.HasValue AndAlso CInt(Me.Value) <> m_InitialValue.Value)
             End Get
         End Property
