@@ -98,13 +98,10 @@ Namespace Configuration.Variables
                     ' A MergeInParent property places its variable in the caller's target group
                     ' instead of the group being built. This applies only when a target was
                     ' passed.
-                    If mergeInParent AndAlso targetVariableGroup IsNot Nothing Then
-                        targetVariableGroup.ChildNodes.Add(newVariable)
-                    Else
-                        group.ChildNodes.Add(newVariable)
-                    End If
+                    Dim parentGroup As VariableGroup = If(mergeInParent AndAlso targetVariableGroup IsNot Nothing, targetVariableGroup, group)
+                    parentGroup.ChildNodes.Add(newVariable)
                     'we need to set the binding rule
-                    Dim b As VariablePropertyBindingRule = DirectCast(If(mergeInParent AndAlso targetVariableGroup IsNot Nothing, targetVariableGroup, group).GetVariableBindingRule(newVariable.Name.Value), VariablePropertyBindingRule)
+                    Dim b As VariablePropertyBindingRule = DirectCast(parentGroup.GetVariableBindingRule(newVariable.Name.Value), VariablePropertyBindingRule)
                     If b IsNot Nothing Then
                         b.PropertyPath.Value = query
                     End If
