@@ -146,11 +146,12 @@ Namespace Shapes.Blocks
         Public Sub SetMonitoredValue(ByVal value As Single, ByVal formattedValue As String)
             ' PropertyChanged fires only when the text or format differs. MonitorValueReceived is
             ' raised on every call.
-            If Not m_DisplayText = PortFormat.GetFormattedSingle(value) _
+            Dim newDisplayText As String = PortFormat.GetFormattedSingle(value)
+            If Not m_DisplayText = newDisplayText _
                 OrElse Not m_TextFormat = formattedValue Then
                 ' Built before the fields are overwritten so it carries the previous text.
-                Dim e As PropertyChangedEventArgs = New PropertyChangedEventArgs(Me, "DisplayText", m_DisplayText, PortFormat.GetFormattedSingle(value))
-                m_DisplayText = PortFormat.GetFormattedSingle(value)
+                Dim e As PropertyChangedEventArgs = New PropertyChangedEventArgs(Me, "DisplayText", m_DisplayText, newDisplayText)
+                m_DisplayText = newDisplayText
                 m_TextFormat = formattedValue
                 OnPropertyChanged(e)
             End If
