@@ -238,7 +238,6 @@ Namespace Debug.IP
                 If (Me.m_Active) Then
                     Me.m_KeepAliveTimer.Start()
                     Me.m_Paused = False
-                    Me.m_Active = True
                 End If
             End If
         End Sub
