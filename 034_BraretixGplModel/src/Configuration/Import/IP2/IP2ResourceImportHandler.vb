@@ -547,20 +547,16 @@ Namespace Configuration.Import.IP2
 
             ' Any failure is passed on to the caller: offline device, missing request definition,
             ' or unparsable reply. Callers can thus tell "nothing stored" from "could not ask".
-            Try
-                Dim json As JObject = JObject.Parse(MyClass.ExecuteGfxConfigurationListRequest().Content)
-                For Each configToken As JProperty In json.Properties()
-                    Dim resourceImportedType As Type = Nothing
-                    Dim resIndex As Integer = -1
-                    ' Only configurations whose ID parses to this handler's imported type are
-                    ' kept. Later callers rely on this filtering.
-                    If Me.Platform.TryParseResourceConfigurationId(configToken.Name, resourceImportedType, resIndex) AndAlso Me.ImportedObjectType Is resourceImportedType Then
-                        result.Add(New GfxServiceDeviceConfigurationInfo(configToken.Name, configToken.Value.ToString()))
-                    End If
-                Next
-            Catch ex As Exception
-                Throw
-            End Try
+            Dim json As JObject = JObject.Parse(MyClass.ExecuteGfxConfigurationListRequest().Content)
+            For Each configToken As JProperty In json.Properties()
+                Dim resourceImportedType As Type = Nothing
+                Dim resIndex As Integer = -1
+                ' Only configurations whose ID parses to this handler's imported type are
+                ' kept. Later callers rely on this filtering.
+                If Me.Platform.TryParseResourceConfigurationId(configToken.Name, resourceImportedType, resIndex) AndAlso Me.ImportedObjectType Is resourceImportedType Then
+                    result.Add(New GfxServiceDeviceConfigurationInfo(configToken.Name, configToken.Value.ToString()))
+                End If
+            Next
 
             Return result
         End Function
