@@ -165,13 +165,7 @@ Namespace Configuration.IP2.Synchronization.SmartSense
 		End Sub
 
 		Private Function HasDeviceBinding(valueBindingPath As String) As Boolean
-			Dim bindingCache As BindingResolutionCache = Nothing
-			If Not BindingResolutionCacheInjectionMonitor.TryGetResolutionCache(bindingCache) Then
-				Return False
-			End If
-
-			' Matches ElementB exactly, or as a path with further segments below it.
-			Return bindingCache.Bindings.Any(Function(b) b.ElementB.Value = valueBindingPath OrElse b.ElementB.Value.StartsWith(valueBindingPath & "/"))
+			Return GetDeviceBinding(valueBindingPath) IsNot Nothing
 		End Function
 
 		Private Function GetDeviceBinding(valueBindingPath As String) As Binding
@@ -180,7 +174,8 @@ Namespace Configuration.IP2.Synchronization.SmartSense
 				Return Nothing
 			End If
 
-			' When several bindings match, the first one in cache order is used.
+			' Matches ElementB exactly, or as a path with further segments below it. When several
+			' bindings match, the first one in cache order is used.
 			Return bindingCache.Bindings.FirstOrDefault(Function(b) b.ElementB.Value = valueBindingPath OrElse b.ElementB.Value.StartsWith(valueBindingPath & "/"))
 		End Function
 
