@@ -1025,15 +1025,12 @@ Namespace Configuration.IP.SmartSense
     End Function
 
     Public Function GetScheduleValueIncrementValue() As Single
-      Dim incrementStepsKey As Double = 0
       Dim incrementStep As Double
       If SmartSenseSchedule._IncrementSteps.TryGetValue(Me.ScheduleValueIncrement.Value, incrementStep) Then
         ' The step is used as it is, so fractional steps such as 1.25 or 2.5 keep their fraction.
         ' The steps offered as choices (1, 5 and 10) are whole.
-        incrementStepsKey = incrementStep
-
         ' For example, key 7 with precision 2 gives 10 / 100 = 0.1.
-        Dim value As Double = ((1 / Math.Pow(10, Me.ScheduleValuePrecision.Value)) * incrementStepsKey)
+        Dim value As Double = ((1 / Math.Pow(10, Me.ScheduleValuePrecision.Value)) * incrementStep)
         Return CSng(value)
       End If
       ' A key missing from the table gives an increment of 0.
