@@ -393,9 +393,7 @@ Public Class BacnetIPLookupTableConfiguration
         For i As Integer = 0 To quantity - 1
             ' Never fewer than two rows; further removals are skipped.
             If m_PanelNumberOfRows > 2 Then
-                Dim removedControl As Control = pepValues.Controls(pepValues.Controls.Count - 1)
-                pepValues.Controls.Remove(removedControl)
-                removedControl.Dispose()
+                RemoveLastValueControl()
                 ' In state text mode no output editors exist, so this list may be empty.
                 If m_OutputEditors.Count > 0 Then
                     m_OutputEditors.RemoveAt(m_OutputEditors.Count - 1)
@@ -406,12 +404,8 @@ Public Class BacnetIPLookupTableConfiguration
                 ' removed.
                 RemoveHandler CType(pepValues.Controls(pepValues.Controls.Count - 1), NumericPropertyEditor).BoundProperty.ValueChanged, AddressOf OnValidation
 
-                removedControl = pepValues.Controls(pepValues.Controls.Count - 1)
-                pepValues.Controls.Remove(removedControl)
-                removedControl.Dispose()
-                removedControl = pepValues.Controls(pepValues.Controls.Count - 1)
-                pepValues.Controls.Remove(removedControl)
-                removedControl.Dispose()
+                RemoveLastValueControl()
+                RemoveLastValueControl()
                 m_InputEditors.RemoveAt(m_InputEditors.Count - 1)
 
                 m_PanelNumberOfRows -= 1
@@ -426,6 +420,15 @@ Public Class BacnetIPLookupTableConfiguration
             pepValues.VerticalScroll.Maximum = 100
             pepValues.VerticalScroll.Minimum = 0
         End If
+    End Sub
+
+    ''' <summary>
+    ''' Removes the last control of the values panel and disposes it.
+    ''' </summary>
+    Private Sub RemoveLastValueControl()
+        Dim removedControl As Control = pepValues.Controls(pepValues.Controls.Count - 1)
+        pepValues.Controls.Remove(removedControl)
+        removedControl.Dispose()
     End Sub
 
     Private Sub UpdateResource()
