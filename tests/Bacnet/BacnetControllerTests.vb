@@ -130,14 +130,12 @@ Public Class BacnetControllerTests
         result.AdditionnalInfo = "The IO Module upgrade file is stored on the Controller1." & Environment.NewLine &
             "Only when the IO Module is connected to the Controller1 is it upgraded with this file."
         data.DeviceUpdateInfo.Add(result)
-        Dim path = IO.Path.GetTempFileName()
-        Try
-            data.SaveUpgradeResultsToFile(path)
+        Using folder As New TempFolder()
+            Dim report = Path.Combine(folder.Path, "Upgrade results.csv")
+            data.SaveUpgradeResultsToFile(report)
             Dim separator = Globalization.CultureInfo.CurrentCulture.TextInfo.ListSeparator
-            Assert.Contains(separator & """" & result.AdditionnalInfo & """" & separator, IO.File.ReadAllText(path))
-        Finally
-            IO.File.Delete(path)
-        End Try
+            Assert.Contains(separator & """" & result.AdditionnalInfo & """" & separator, File.ReadAllText(report))
+        End Using
     End Sub
 
     Private Shared Function Find(Of T As Class)(objects As IEnumerable(Of Braretix.Network.Win.ObjectTree.IDisplayableObject), match As Func(Of T, Boolean)) As T
