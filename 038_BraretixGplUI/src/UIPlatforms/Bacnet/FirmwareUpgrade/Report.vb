@@ -12,10 +12,6 @@ Namespace UIPlatforms.Bacnet.FirmwareUpgrade
 #Region "Members"
     Private m_Wizard As WizardManager
     Private m_PageMapIcon As Image
-    ''' <summary>
-    ''' Holds the results in the order the wizard gave them.
-    ''' </summary>
-    Private m_UpdateInfoCollection As New List(Of UpgradeFirmwareResults)
 #End Region
 
 #Region "Events Handlers"
@@ -118,8 +114,6 @@ Namespace UIPlatforms.Bacnet.FirmwareUpgrade
     Public Sub ShowPage() Implements IWizardPage.ShowPage
 
       For Each UpdateResult As UpgradeFirmwareResults In m_Wizard.GetData(Of UpgradeFirmwareWizardData)().DeviceUpdateInfo
-        'Add the element in the list
-        m_UpdateInfoCollection.Add(UpdateResult)
         'Add the device information in the grid view
         Dim RowIndex As Integer = dgView.Rows.Add(UpdateResult.DevicePath, imgObjects.Images(CInt(UpdateResult.DeviceStatus)), UpdateResult.StatusDescription, "Details")
         dgView.Rows(RowIndex).Tag = UpdateResult

@@ -9,10 +9,6 @@ Namespace UIPlatforms.ShortStack.FirmwareUpgrade
         Implements IWizardPage
 
         Private m_Wizard As WizardManager
-        ''' <summary>
-        ''' Holds the results in the order the wizard gave them.
-        ''' </summary>
-        Private m_UpdateInfoCollection As List(Of UpgradeFirmwareResults) = New List(Of UpgradeFirmwareResults)
         Private m_PageMapIcon As System.Drawing.Image
 
         Public Property Wizard() As WizardManager Implements IWizardPage.Wizard
@@ -72,9 +68,7 @@ Namespace UIPlatforms.ShortStack.FirmwareUpgrade
         End Function
 
         Public Sub ShowPage() Implements IWizardPage.ShowPage
-            ' Appends without clearing, so rows and list stay aligned only while both start empty.
             For Each updateInfo As UpgradeFirmwareResults In m_Wizard.GetData(Of UpgradeFirmwareWizardData).DeviceUpdateInfo
-                m_UpdateInfoCollection.Add(updateInfo)
                 ' DeviceStatus is used as an image index, so it must map to a loaded image.
                 Dim rowIndex As Integer = dgView.Rows.Add(updateInfo.DevicePath, imgObjects.Images.Item(updateInfo.DeviceStatus), updateInfo.StatusDescription, "Details")
                 dgView.Rows(rowIndex).Tag = updateInfo
