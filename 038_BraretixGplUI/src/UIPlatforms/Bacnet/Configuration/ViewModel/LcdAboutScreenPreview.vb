@@ -165,8 +165,6 @@ Partial Public Class LcdAboutScreenPreview
           Resource.AboutImage.Value = DirectCast(bmp.Clone, Bitmap)
           UpdateImagePreview()
         End Using
-      Catch ex As OutOfMemoryException '.NET 1.1 BUG
-        MessageBox.Show("The file can not be read. The file might be corrupted or be of an unsupported file format.", ApplicationInformation.ApplicationName, MessageBoxButtons.OK, MessageBoxIcon.Error)
       Catch ex As Exception
         MessageBox.Show("The file can not be read. The file might be corrupted or be of an unsupported file format.", ApplicationInformation.ApplicationName, MessageBoxButtons.OK, MessageBoxIcon.Error)
       End Try
