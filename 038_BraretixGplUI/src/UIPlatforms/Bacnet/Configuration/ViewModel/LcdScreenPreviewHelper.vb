@@ -15,13 +15,9 @@ Public NotInheritable Class LcdScreenPreviewHelper
         previewContainer.Controls.CopyTo(oldControls, 0)
         previewContainer.Controls.Clear()
         For Each oldControl As Control In oldControls
-            If TypeOf oldControl Is Label Then
-                Dim oldFont As Font = oldControl.Font
-                oldControl.Dispose()
-                oldFont.Dispose()
-            Else
-                oldControl.Dispose()
-            End If
+            Dim oldFont As Font = oldControl.Font
+            oldControl.Dispose()
+            oldFont.Dispose()
         Next
 
         For i As Integer = 0 To textLines.Count - 1
