@@ -118,15 +118,11 @@ Namespace UIPlatforms.Common
                 Dim _block As Type = GetGroupBlockType(CType(item, ModuleObjectCommandGroup))
                 If _block IsNot Nothing Then
                     ' Several enum values may map to the same block type, and they then share its
-                    ' group.
+                    ' group, so each call registers each block type only once.
                     If Not m_GroupCommands.ContainsKey(_block) OrElse m_GroupCommands(_block) IsNot parentmodulecommand Then
                         m_GroupCommands(_block) = parentmodulecommand
                         RegisterObjectAction(_block, parentmodulecommand)
                     End If
-                    ' From here on the loop uses the group stored for this block type, which is
-                    ' always the group created by this call, so each call registers each block
-                    ' type only once.
-                    parentmodulecommand = m_GroupCommands(_block)
                     AddStaticModuleGroupCommands(parentmodulecommand, CType(item, ModuleObjectCommandGroup))
                 End If
             Next item
