@@ -330,12 +330,18 @@ Public Class ObjectReferenceForm
             Me.SelectableReferenceables.Add(referenceable)
         Next
 
-        'Update the totals and reposition the labels.
+        UpdateTotalNumberOfItems()
+
+    End Sub
+
+    ''' <summary>
+    ''' Update the totals and reposition the labels.
+    ''' </summary>
+    Private Sub UpdateTotalNumberOfItems()
         Me.m_TotalNumberOfItemsLabel.Text = String.Format(" {0} items ", Me.SelectableReferenceables.Count)
         ' The total label autosizes to its text, so " 7 items " and " 1234 items " differ in
         ' width, and the selection count is moved to follow it.
         Me.LabelSelectionCount.Location = New Point(Me.m_TotalNumberOfItemsLabel.Left + Me.m_TotalNumberOfItemsLabel.Width, Me.m_TotalNumberOfItemsLabel.Top)
-
     End Sub
 
     ''' <summary>
@@ -382,9 +388,7 @@ Public Class ObjectReferenceForm
 
         Next
 
-        'Update the totals and reposition the labels.
-        Me.m_TotalNumberOfItemsLabel.Text = String.Format(" {0} items ", Me.SelectableReferenceables.Count)
-        Me.LabelSelectionCount.Location = New Point(Me.m_TotalNumberOfItemsLabel.Left + Me.m_TotalNumberOfItemsLabel.Width, Me.m_TotalNumberOfItemsLabel.Top)
+        UpdateTotalNumberOfItems()
     End Sub
 
     ''' <summary>
