@@ -34,7 +34,6 @@ Public Class DeviceUpdate
     Private m_NumberOfTicksDuration As Integer
     Private m_LastTotalRemainingTimeComputed As TimeSpan
     Private m_FirmwareFile As FirmwareFile
-    Private m_ReportedDeviceName As String
     ''' <summary>
     ''' This is 1 s in 100 ns ticks. It is used until a block has been timed, for example when the
     ''' first device is skipped before sending anything.
@@ -236,8 +235,7 @@ Public Class DeviceUpdate
     Private Sub bgWorker_ReportProgress(ByVal sender As System.Object, ByVal e As System.ComponentModel.ProgressChangedEventArgs) Handles bgWorker.ProgressChanged
         ' The value is the 1-based block number, not a percentage. It is used directly as the bar
         ' value.
-        m_ReportedDeviceName = CStr(e.UserState)
-        UpdateDeviceProgress(e.ProgressPercentage)
+        UpdateDeviceProgress(e.ProgressPercentage, CStr(e.UserState))
     End Sub
 
     Private Sub UpdateProgressBar(ByVal pgBar As ProgressBar, ByVal lblPercent As Label, ByVal value As Integer, ByVal time As Integer)
@@ -249,12 +247,12 @@ Public Class DeviceUpdate
         Threading.Thread.Sleep(time)
     End Sub
 
-    Private Sub UpdateDeviceProgress(ByVal deviceProgress As Integer)
+    Private Sub UpdateDeviceProgress(ByVal deviceProgress As Integer, ByVal deviceName As String)
         UpdateProgressBar(prgCurrentDevice, lblDevicePercent, deviceProgress, 1000)
         UpdateBlockEstimate()
         UpdateDuration()
 
-        lblCurrentDeviceName.Text = m_ReportedDeviceName
+        lblCurrentDeviceName.Text = deviceName
         lblCurrentDeviceName.Refresh()
 
     End Sub

@@ -32,7 +32,6 @@ Namespace UIPlatforms.ShortStack.FirmwareUpgrade
         Private m_NumberOfTicksDuration As Integer
         Private m_LastTotalRemainingTimeComputed As TimeSpan
         Private m_FirmwareFile As FirmwareFile
-        Private m_ReportedDeviceName As String
         ''' <summary>
         ''' 10,000,000 ticks is one second. It is used as the block time until the first progress
         ''' report replaces it.
@@ -230,8 +229,7 @@ Namespace UIPlatforms.ShortStack.FirmwareUpgrade
         End Sub
 
         Private Sub bgWorker_ReportProgress(sender As Object, e As System.ComponentModel.ProgressChangedEventArgs) Handles bgWorker.ProgressChanged
-            m_ReportedDeviceName = CStr(e.UserState)
-            UpdateDeviceProgress(e.ProgressPercentage)
+            UpdateDeviceProgress(e.ProgressPercentage, CStr(e.UserState))
         End Sub
 
         ''' <summary>
@@ -246,11 +244,11 @@ Namespace UIPlatforms.ShortStack.FirmwareUpgrade
             Threading.Thread.Sleep(time)
         End Sub
 
-        Private Sub UpdateDeviceProgress(deviceProgress As Integer)
+        Private Sub UpdateDeviceProgress(deviceProgress As Integer, deviceName As String)
             UpdateProgressBar(prgCurrentDevice, lblDevicePercent, deviceProgress, 1000)
             UpdateBlockEstimate()
             UpdateDuration()
-            lblCurrentDeviceName.Text = m_ReportedDeviceName
+            lblCurrentDeviceName.Text = deviceName
             lblCurrentDeviceName.Refresh()
         End Sub
 
