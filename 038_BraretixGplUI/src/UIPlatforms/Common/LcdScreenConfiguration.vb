@@ -527,7 +527,7 @@ Public Class LcdScreenConfiguration
         For Each item As Object In cbDefaultLanguage.Items
             ' This list is filled only by the CheckedChanged and SelectedIndexChanged handlers
             ' fired by the assignments above, so those assignments must run before this lookup. If
-            ' no entry matches DefaultLanguageId, nothing is selected and SaveLanguagePage will
+            ' no entry matches DefaultLanguageId, nothing is selected and IsLanguagePageValid will
             ' reject the dialog.
             If DirectCast(item, LcdScreenDefaultLanguageInfo).LanguageId = ConfigurationHolder.DefaultLanguageId Then
                 cbDefaultLanguage.SelectedItem = item
@@ -713,10 +713,6 @@ Public Class LcdScreenConfiguration
         Return Not errorFound
     End Function
     Private Function SaveLanguagePage() As Boolean
-
-        If (Not IsLanguagePageValid()) Then
-            Return False
-        End If
 
         ConfigurationHolder.UseBuiltInEnglish = cbEnglish.Checked
         ConfigurationHolder.UseBuiltInFrench = cbFrench.Checked
