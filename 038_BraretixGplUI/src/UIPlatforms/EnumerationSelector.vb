@@ -268,8 +268,8 @@ Namespace UIPlatforms
     ''' <param name="enumeration">The enumeration to select.</param>
     Public Sub FindAndLoadEnumerationInTreeView(enumeration As Enumeration)
 
-      ' Every manager's contents are loaded, unless already present, before searching. The loop stops at the first top-level
-      ' node whose tag is not a container.
+      ' Every manager's contents are loaded, unless already present, before searching. The loop
+      ' stops at the first top-level node whose tag is not a container.
       For Each manager As UltraTreeNode In Nodes
         Dim container As IEnumerationContainer = TryCast(manager.Tag, IEnumerationContainer)
         If container Is Nothing Then
