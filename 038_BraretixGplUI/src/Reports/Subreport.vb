@@ -341,8 +341,9 @@ Public Class SubreportDataGridViewTable
         End If
 
         ' The title prints only once per run, on the first page of this table with room for it.
-        ' The header prints while m_NextRowIndex is 0, and on later pages only when TableHeaderOnNewPage
-        ' is set. A False return means the page is full and e.HasMorePages is already set.
+        ' The header prints while m_NextRowIndex is 0, and on later pages only when
+        ' TableHeaderOnNewPage is set. A False return means the page is full and e.HasMorePages is
+        ' already set.
         If (Not m_TitlePrinted AndAlso Not Me.PrintString(Title, Me.Font.Size + 1, FontStyle.Bold, 2, e)) Then
             Return False
         End If
@@ -617,9 +618,9 @@ Public Class SubreportDataGridViewTable
     End Function
 
     ''' <summary>
-    ''' When the row first does not fit, nothing is drawn, m_NextRowIndex stays on this row, and the next
-    ''' Print call starts with it. If it again does not fit there, it is drawn cut to the space left.
-    ''' Only a row that is drawn moves m_NextRowIndex on.
+    ''' When the row first does not fit, nothing is drawn, m_NextRowIndex stays on this row, and the
+    ''' next Print call starts with it. If it again does not fit there, it is drawn cut to the space
+    ''' left. Only a row that is drawn moves m_NextRowIndex on.
     ''' </summary>
     Private Function PrintRow(ByVal row As Integer, ByVal e As Drawing.Printing.PrintPageEventArgs) As Boolean
         Dim BoundingRectangle As Rectangle

@@ -41,7 +41,8 @@ Public Class InternalVariablesViewer
 		request(6) = &H0
 
 		Dim response As Byte() = CType(Me.Application.DevicePlatform, ShortStackPlatform).SendPrivateTransferMessage(Braretix.Network.Data.Lon.ExplicitMessageType.Read, PrivateTransferService.ReadWriteMemoryElement, request)
-		' With no response, or only an error code, 0 is returned and saved, which looks the same as a real zero.
+		' With no response, or only an error code, 0 is returned and saved, which looks the same as a
+		' real zero.
 		If response IsNot Nothing AndAlso response.Length >= 7 + 4 Then
 			Return BinaryConverter.ToSingle(response, 7)
 		Else
