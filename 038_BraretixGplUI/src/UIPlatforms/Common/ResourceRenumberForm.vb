@@ -247,14 +247,6 @@ Namespace UIPlatforms.Common
       Return result
     End Function
 
-    Private Function GetValueList() As List(Of String)
-      Dim value As New List(Of String)
-      For Each element As IndexItem In Items.Values
-        value.Add(element.Number)
-      Next
-      Return value
-    End Function
-
     Private Sub CreateActionTools()
       CreateActionTool("AutoAssignNumberKey", "Set Number(s)", "Set new number(s) of selected item(s).", "AssignNumbers", AddressOf OnAssignNumbers)
       CreateActionTool("ClearNumberKey", "Clear Number(s)", "Clear new number(s) of selected item(s).", "ClearLarge", AddressOf OnClearNumbers)
