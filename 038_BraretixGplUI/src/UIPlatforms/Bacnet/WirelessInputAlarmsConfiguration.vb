@@ -55,16 +55,14 @@ Public Class WirelessInputAlarmsConfiguration
         End If
     End Sub
     Private Sub Cancel_Button_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Cancel_Button.Click
-        ' Because edits were applied live, the snapshot must be written back before the dialog
+        ' Because edits were applied live, FormClosing writes the snapshot back as the dialog
         ' closes.
-        RestoreLastSavedAlarmsConfiguration()
-
         Me.DialogResult = DialogResult.Cancel
         Me.Close()
     End Sub
 
     Private Sub WirelessInputAlarmsConfiguration_FormClosing(ByVal sender As System.Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
-        ' Any close that is not OK (close box, Alt+F4, Escape) writes the snapshot back.
+        ' Any close that is not OK (Cancel, close box, Alt+F4, Escape) writes the snapshot back.
         If Me.DialogResult <> DialogResult.OK Then
             RestoreLastSavedAlarmsConfiguration()
         End If
