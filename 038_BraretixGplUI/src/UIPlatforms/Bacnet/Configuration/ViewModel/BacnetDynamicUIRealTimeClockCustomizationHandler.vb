@@ -24,10 +24,6 @@ Namespace UIPlatforms.Bacnet.Configuration.ViewModel
         ''' </summary>
         Private m_ReadButton As Button
         Private m_SyncButton As Button
-        ''' <summary>
-        ''' A recipient link reports its errors to the recipient editor whose link was clicked.
-        ''' </summary>
-        Private m_RecipientEditor As PropertyEditor
 #End Region
 
 #Region " Public Properties "
@@ -83,16 +79,15 @@ Namespace UIPlatforms.Bacnet.Configuration.ViewModel
             selectDeviceLink.LinkColor = Color.CornflowerBlue
             selectDeviceLink.Enabled = True
 
+            ' A recipient link reports its errors to the recipient editor whose link was clicked.
             AddHandler selectDeviceLink.Click, Sub(clickSender As Object, clickEvent As EventArgs)
-                m_RecipientEditor = editor
-                SelectDevice(prop)
+                SelectDevice(prop, editor)
             End Sub
 
             editor.ExtraControls.Add(selectDeviceLink)
-            m_RecipientEditor = editor
         End Sub
 
-        Private Sub SelectDevice(prop As ObjectProperty)
+        Private Sub SelectDevice(prop As ObjectProperty, editor As PropertyEditor)
             Dim deviceInstance As IDevice = Nothing
             ' With no network, the dialog still opens, just without a preselected device.
             Dim network As INetwork = CType(prop.Owner, BacnetRecipientViewModel).Resource.DevicePlatform.Device.GetOwnerOfType(Of INetwork)()
@@ -115,9 +110,9 @@ Namespace UIPlatforms.Bacnet.Configuration.ViewModel
                     ' property unchanged and shows an error on the editor instead.
                     If Instance > 0 Then
                         prop.Value = Instance
-                        m_RecipientEditor.CustomError = String.Empty
+                        editor.CustomError = String.Empty
                     Else
-                        m_RecipientEditor.CustomError = String.Format("Invalid device instance ({0})", Instance)
+                        editor.CustomError = String.Format("Invalid device instance ({0})", Instance)
                     End If
                 End If
             End Using
