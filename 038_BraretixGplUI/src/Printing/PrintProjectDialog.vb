@@ -259,17 +259,16 @@ Public Class PrintProjectDialog
     End Sub
 
     Private Function IsAnyNodeChecked(ByVal trNodeCollection As TreeNodesCollection) As Boolean
-        Dim result As Boolean = False
         For Each node As UltraTreeNode In trNodeCollection
             If node.CheckedState = CheckState.Checked Then
                 Return True
             End If
-            If node.Nodes.Count > 0 Then
-                result = result OrElse IsAnyNodeChecked(node.Nodes)
+            If node.Nodes.Count > 0 AndAlso IsAnyNodeChecked(node.Nodes) Then
+                Return True
             End If
         Next
 
-        Return result
+        Return False
     End Function
 
     Private Function CanPrint() As Boolean
