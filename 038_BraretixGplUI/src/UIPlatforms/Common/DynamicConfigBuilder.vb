@@ -379,9 +379,7 @@ Partial Public Class DynamicConfigBuilder
                     ' Assembly node text embeds the assembly's list index. After any assembly
                     ' move, every assembly node is renamed, not just the two that swapped.
                     Me.m_Holder.Assemblies.MoveItemToIndex(DirectCast(node.Tag, Assembly), node.Index + factor)
-                    For Each asmNode As UltraTreeNode In Me.utvAssemblies.Nodes
-                        UpdateDynamicObjectNodeText(asmNode, DirectCast(asmNode.Tag, DynamicConfigObject))
-                    Next
+                    UpdateAssemblyNodesText()
                 ElseIf TypeOf node.Tag Is DynamicConfigCommand Then
                     ' A command node's parent is always its assembly node.
                     DirectCast(node.Parent.Tag, Assembly).Commands.MoveItemToIndex(DirectCast(node.Tag, DynamicConfigCommand), node.Index + factor)
@@ -616,9 +614,7 @@ Partial Public Class DynamicConfigBuilder
             asmNode.Remove()
         End If
 
-        For Each otherNode As UltraTreeNode In Me.utvAssemblies.Nodes
-            UpdateDynamicObjectNodeText(otherNode, DirectCast(otherNode.Tag, DynamicConfigObject))
-        Next
+        UpdateAssemblyNodesText()
 
         For Each cmd In asm.Commands
             RemoveCommandFromView(cmd)
@@ -825,6 +821,15 @@ Partial Public Class DynamicConfigBuilder
         ElseIf TypeOf obj Is DynamicConfigCommand Then
             node.Text = obj.ToString()
         End If
+    End Sub
+
+    ''' <summary>
+    ''' Renames every assembly node, since each one's text embeds its assembly's list index.
+    ''' </summary>
+    Private Sub UpdateAssemblyNodesText()
+        For Each asmNode As UltraTreeNode In Me.utvAssemblies.Nodes
+            UpdateDynamicObjectNodeText(asmNode, DirectCast(asmNode.Tag, DynamicConfigObject))
+        Next
     End Sub
 
     ''' <summary>
