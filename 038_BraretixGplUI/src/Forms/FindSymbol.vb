@@ -324,9 +324,10 @@ Public Class FindSymbol
 
         btnFindAll.Enabled = True
         ' These buttons are re-enabled only when the search text is not empty.
-        btnFindNext.Enabled = Not String.IsNullOrEmpty(cboSearchText.Text) AndAlso Not chkSearchInResourceProperties.Checked AndAlso Not chkSearchInResourceType.Checked
-        btnReplaceNext.Enabled = Not String.IsNullOrEmpty(cboSearchText.Text) AndAlso Not chkSearchInResourceProperties.Checked AndAlso Not chkSearchInResourceType.Checked
-        btnReplaceAll.Enabled = Not String.IsNullOrEmpty(cboSearchText.Text)
+        Dim canSearch As Boolean = Not String.IsNullOrEmpty(cboSearchText.Text)
+        btnFindNext.Enabled = canSearch AndAlso Not chkSearchInResourceProperties.Checked AndAlso Not chkSearchInResourceType.Checked
+        btnReplaceNext.Enabled = canSearch AndAlso Not chkSearchInResourceProperties.Checked AndAlso Not chkSearchInResourceType.Checked
+        btnReplaceAll.Enabled = canSearch
         prgSearchProgress.Visible = False
     End Sub
 #End Region
