@@ -114,7 +114,7 @@ Public Class FindSymbol
                 ' Workaround for weird layout bug that happens only in Win7 when changing the value of "Until Braretix.Win.ToolStripManager.ShowAllAcceleratorKeys" while 
                 ' loading a project (with Window Maximized before stopping the debugger).   Suspending the layout when changing visible/enabled properties resolves
                 ' this (very visual) problem ...
-                If Environment.OSVersion.Version.Major > 6 OrElse (Environment.OSVersion.Version.Major = 6 AndAlso Environment.OSVersion.Version.Minor >= 2) Then
+                If Environment.OSVersion.Version >= New Version(6, 2) Then
                     ' Call only if running Win8 or higher ...
                     Win.Controls.LayoutLogic.SuspendLayout(Me)
                     suspended = True
