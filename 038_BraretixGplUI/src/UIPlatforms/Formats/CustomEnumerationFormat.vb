@@ -253,9 +253,9 @@ Public Class CustomEnumerationFormat
 
     Private Function GetEditedFormat() As PortFormat Implements IFormatEditor.GetEditedFormat
 
-        ' The result is Nothing while no name is shown or no manager is selected. Otherwise it is
-        ' built from the selector's current selection, not from m_EditedEnumeration.
-        If String.IsNullOrEmpty(UltraComboEditor1.NullText.Trim) OrElse (m_EnumerationSelector.SelectedEnumerationManager Is Nothing) Then
+        ' The result is Nothing while no name is shown or no manager or enumeration is selected.
+        ' Otherwise it is built from the selector's current selection, not from m_EditedEnumeration.
+        If String.IsNullOrEmpty(UltraComboEditor1.NullText.Trim) OrElse (m_EnumerationSelector.SelectedEnumerationManager Is Nothing) OrElse (m_EnumerationSelector.SelectedEnumeration Is Nothing) Then
             GetEditedFormat = Nothing
         Else
             GetEditedFormat = New EnumFormat(m_EnumerationSelector.SelectedEnumerationManager.ManagerKey, m_EnumerationSelector.SelectedEnumeration.Key)
