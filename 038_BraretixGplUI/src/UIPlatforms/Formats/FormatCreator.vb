@@ -87,7 +87,7 @@ Public Class FormatCreator
     End Sub
 
     Private Sub OK_Button_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnOK.Click
-        If m_Editors(cboFormatTypes.SelectedIndex).IsFormatValid Then
+        If cboFormatTypes.SelectedIndex >= 0 AndAlso m_Editors(cboFormatTypes.SelectedIndex).IsFormatValid Then
             m_Format = m_Editors(cboFormatTypes.SelectedIndex).GetEditedFormat
             DialogResult = Windows.Forms.DialogResult.OK
             Close()
@@ -144,7 +144,7 @@ Public Class FormatCreator
     End Sub
 
     Private Function GetEditedFormat() As PortFormat
-        If m_Editors(cboFormatTypes.SelectedIndex).IsFormatValid Then
+        If cboFormatTypes.SelectedIndex >= 0 AndAlso m_Editors(cboFormatTypes.SelectedIndex).IsFormatValid Then
             Return m_Editors(cboFormatTypes.SelectedIndex).GetEditedFormat
         Else
             Return Nothing
@@ -189,6 +189,7 @@ Public Class FormatCreator
                 Dim fav As New FavoriteFormatManager
                 fav.Application = Application
                 fav.ShowDialog()
+                fav.Dispose()
             Case "ClearRecentFormats"
                 If MessageBox.Show("Are-you sure you want to clear the list or recent formats?", ApplicationInformation.ApplicationName, MessageBoxButtons.YesNo, MessageBoxIcon.Question) = Windows.Forms.DialogResult.Yes Then
                     RecentFormatHelper.ClearRecentFormats()
@@ -206,7 +207,7 @@ Public Class FormatCreator
         ' Each editor is instantiated only to read which format type it supports. When the type is
         ' locked, only the current format's type is offered, or none if there is no valid format.
         If AllowFormatTypeChange Then
-            For Each editType As Type In m_Application.UIPlatform.GetFormatEditorTypes()
+            For Each editType As Type In If(FormatTypes Is Nothing, m_Application.UIPlatform.GetFormatEditorTypes(), FormatTypes)
                 If GetType(IFormatEditor).IsAssignableFrom(editType) Then
                     Dim editor As IFormatEditor = Activator.CreateInstance(editType)
                     displayableFormatTypes.Add(editor.FormatTypeSupported)
