@@ -181,18 +181,20 @@ Public Class GridViewLimitedResourceEditor
         ' Link cells in a selected row take HighlightText so they stay readable on the highlight
         ' background. Other link cells fall back to their column's LinkColor, which assumes link
         ' cells only sit in DataGridViewLinkColumn columns.
-        For Each dataGridViewcell As DataGridViewCell In Me.Rows(e.RowIndex).Cells
-            If TypeOf dataGridViewcell Is DataGridViewLinkCell Then
-                If dataGridViewcell.Selected = True Then
-                    CType(dataGridViewcell, DataGridViewLinkCell).LinkColor = SystemColors.HighlightText
-                Else
-                    CType(dataGridViewcell, DataGridViewLinkCell).LinkColor = CType(Me.Columns(dataGridViewcell.ColumnIndex), DataGridViewLinkColumn).LinkColor
+        If e.RowIndex >= 0 Then
+            For Each dataGridViewcell As DataGridViewCell In Me.Rows(e.RowIndex).Cells
+                If TypeOf dataGridViewcell Is DataGridViewLinkCell Then
+                    If dataGridViewcell.Selected = True Then
+                        CType(dataGridViewcell, DataGridViewLinkCell).LinkColor = SystemColors.HighlightText
+                    Else
+                        CType(dataGridViewcell, DataGridViewLinkCell).LinkColor = CType(Me.Columns(dataGridViewcell.ColumnIndex), DataGridViewLinkColumn).LinkColor
+
+                    End If
 
                 End If
 
-            End If
-
-        Next
+            Next
+        End If
 
 
         MyBase.OnCellFormatting(e)
@@ -341,14 +343,17 @@ Public Class GridViewLimitedResourceEditor
     Protected Overrides Function ProcessDataGridViewKey(ByVal e As System.Windows.Forms.KeyEventArgs) As Boolean
         Select Case e.KeyCode
             Case Keys.Enter
+                Me.ItemSelected = True
                 Me.CloseDropDown()
                 Return True
             Case Keys.Home
+                If Me.Rows.Count = 0 Then Return True
                 Me.ClearSelection()
                 Me.Rows(0).Selected = True
                 Me.FirstDisplayedScrollingRowIndex = 0
                 Return True
             Case Keys.End
+                If Me.Rows.Count = 0 Then Return True
                 Me.ClearSelection()
                 Me.Rows(Me.Rows.Count - 1).Selected = True
                 Me.FirstDisplayedScrollingRowIndex = Me.Rows.Count - 1
