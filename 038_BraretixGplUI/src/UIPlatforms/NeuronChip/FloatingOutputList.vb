@@ -291,7 +291,7 @@ Public Class FloatingOutputEditor
             Dim myControl As FloatingOutputList
             myControl = New FloatingOutputList
             myControl.Application = m_Application
-            myControl.FloatingOutput = CType(context.Instance, FloatingOutput)
+            myControl.FloatingOutput = v_FloatingOutput
             myControl.SelectedFloatingOutputIndex = v_FloatingOutput.Index
             myControl.LoadFloatingOutputs()
 
