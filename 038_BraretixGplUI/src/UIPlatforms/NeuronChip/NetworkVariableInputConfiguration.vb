@@ -107,7 +107,7 @@ Public Class NetworkVariableInputConfiguration
 
         ' The warning icon is shown and hidden together with its label.
         lblIsBoundWarning.Visible = Network.Data.Lon.NetworkVariableExtensions.IsBound(oNV)
-        picWarning.Visible = lblIsBoundWarning.Visible
+        picWarning.Visible = Network.Data.Lon.NetworkVariableExtensions.IsBound(oNV)
 
     End Sub
 
