@@ -646,6 +646,7 @@ Namespace UIPlatforms.NeuronChip
 				If TypeOf value Is KeyValuePair(Of Integer, String) Then
 					resource.ConstantValue.Value = DirectCast(value, KeyValuePair(Of Integer, String)).Key
 					networkVar.Value = DirectCast(value, KeyValuePair(Of Integer, String)).Key
+					resource.Save()
 				Else
 					resource.ConstantValue.Value = value
 					networkVar.Value = value
@@ -687,6 +688,7 @@ Namespace UIPlatforms.NeuronChip
 								networkVar.Value = resource.ConstantValue.Value
 								networkVar.OwnerEntity.Save()
 							Else
+								networkVar.Value = resource.ConstantValue.Value
 								networkVar.Save()
 							End If
 							' The project resource is saved in both branches, after the device
