@@ -304,7 +304,7 @@ Namespace UIPlatforms.NeuronChip
                     CType(m_Resource.HomePageFlag, ConfigurationProperty).RootFieldNode.Nodes(4).Value = 0 'bfeHomePageFlag4
                     CType(m_Resource.HomePageFlag, ConfigurationProperty).RootFieldNode.Nodes(2).Value = 1 'bfeHomePageFlag2
 
-                    bfeHomePageFlag3.Enabled = True
+                    bfeHomePageFlag3.Enabled = False
 
             End Select
 
