@@ -136,6 +136,8 @@ Public Class ValueEditor
                     End If
                 End If
 
+                Me.DialogResult = System.Windows.Forms.DialogResult.OK
+                Me.Close()
             Catch ex As FieldValueOutOfRangeException
                 MessageBox.Show(ex.Message, _
                     ApplicationInformation.ApplicationName, _
@@ -145,9 +147,6 @@ Public Class ValueEditor
             Catch ex As Exception
                 ErrorManager.LogError(ex)
             End Try
-
-            Me.DialogResult = System.Windows.Forms.DialogResult.OK
-            Me.Close()
         End If
     End Sub
 
