@@ -68,8 +68,8 @@ Public Class VavDuctAreaCalculator
         If m_UIPlatform.Application.ProjectManager.Project.MeasurementSystem = MeasurementSystem.Metric Then
             ductLength.SetCustomUnits("meters")
             m_DuctDiameter = New ScalarTreeNode(Nothing, ductLength, 0, 408, 1, -2, 0)
-            m_DuctHeigh = New ScalarTreeNode(Nothing, ductLength, 0, 1311, 1, -2, 0)
-            m_DuctWidth = New ScalarTreeNode(Nothing, ductLength, 0, 1311, 1, -2, 0)
+            m_DuctHeigh = New ScalarTreeNode(Nothing, ductLength, 0, 408, 1, -2, 0)
+            m_DuctWidth = New ScalarTreeNode(Nothing, ductLength, 0, 408, 1, -2, 0)
             ductArea.SetCustomUnits("square meters")
             m_DuctArea = New ScalarTreeNode(Nothing, ductArea, 0, 1311, 1, -2, 0)
         Else
@@ -180,8 +180,8 @@ Public Class VavDuctAreaCalculator
 #End Region
 
     Private Sub btnOK_Click(sender As Object, e As EventArgs) Handles btnOK.Click
-        ' A diameter in error blocks saving for either shape.
-        If Not veDuctDiameter.IsInError Then
+        ' A diameter in error blocks saving for the round shape.
+        If Not (rbRound.Checked AndAlso veDuctDiameter.IsInError) Then
             Cursor = Windows.Forms.Cursors.WaitCursor
             If rbRound.Checked Then
                 If veDuctArea.IsInError Then
@@ -189,7 +189,7 @@ Public Class VavDuctAreaCalculator
                     Exit Sub
                 End If
             Else
-                If (veDuctHeight.IsInError Or veDuctWidth.IsInError) Then
+                If (veDuctHeight.IsInError Or veDuctWidth.IsInError Or veDuctArea.IsInError) Then
                     Cursor = Windows.Forms.Cursors.Default
                     Exit Sub
                 End If
