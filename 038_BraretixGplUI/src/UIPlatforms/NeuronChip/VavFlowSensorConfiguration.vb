@@ -218,12 +218,15 @@ Partial Public Class VavFlowSensorConfiguration
         objPanel.Cancel()
         m_PressureResource.Cancel()
 
-        ' A failure here is swallowed so that the handlers below are always removed.
+        ' A failure here is reported to the user while the device is online, and the handlers
+        ' below are always removed.
         Try
             m_NvMonitor.StopMonitoring()
             m_BalancingManager.NormalOperation()
         Catch ex As Exception
-
+            If m_UIPlatform.Application.DevicePlatform.DeviceIsOnline Then
+                MessageBox.Show(String.Format(My.Resources.UI_Strings.General_RequestedOperationErrorOccured, Environment.NewLine & ex.Message), ApplicationInformation.ApplicationName, MessageBoxButtons.OK, MessageBoxIcon.Error)
+            End If
         End Try
 
         RemoveHandler m_FlowResource.BalancingMode.ValueChanged, AddressOf OnBalancingModeChanged
