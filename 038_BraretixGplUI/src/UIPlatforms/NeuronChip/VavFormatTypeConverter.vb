@@ -91,16 +91,25 @@ Public Class VavFormatTypeConverter
 
     Private Function IsArrayElementsHaveSameNvType(ByVal values As Array) As Boolean
         If values.Length = 0 Then Return False
-        ' Element zero is the reference; every other element's IndexProperty resource must have
-        ' the same FullTypeName, ignoring case.
-        Dim baseNetworkVariableChangeableType As INetworkVariableChangeableType = CType(CType(values(0), ILimitedResource).IndexProperty.Resource, INetworkVariableChangeableType)
+        ' Element zero is the reference; every other element's resource for the converter's
+        ' resource type must have the same FullTypeName, ignoring case.
+        Dim baseNetworkVariableChangeableType As INetworkVariableChangeableType = GetElementNvResource(values(0))
         For i As Integer = 1 To values.Length - 1
-            If Not String.Equals(CType(CType(values(i), ILimitedResource).IndexProperty.Resource, INetworkVariableChangeableType).NvType.FullTypeName, baseNetworkVariableChangeableType.NvType.FullTypeName, StringComparison.InvariantCultureIgnoreCase) Then
+            If Not String.Equals(GetElementNvResource(values(i)).NvType.FullTypeName, baseNetworkVariableChangeableType.NvType.FullTypeName, StringComparison.InvariantCultureIgnoreCase) Then
                 Return False
             End If
         Next
         Return True
 
+    End Function
+
+    Private Function GetElementNvResource(ByVal value As Object) As INetworkVariableChangeableType
+        If Me.m_resourcetype Is GetType(NeuronChipVavFlowSensorResource) Then
+            Return CType(CType(value, Braretix.Gpl.Model.Shapes.Blocks.FlowSensor).FlowIndexProperty.Resource, INetworkVariableChangeableType)
+        ElseIf Me.m_resourcetype Is GetType(NeuronChipVavPressureModuleResource) Then
+            Return CType(CType(value, Braretix.Gpl.Model.Shapes.Blocks.FlowSensor).PressureIndexProperty.Resource, INetworkVariableChangeableType)
+        End If
+        Return CType(CType(value, ILimitedResource).IndexProperty.Resource, INetworkVariableChangeableType)
     End Function
 
 End Class
