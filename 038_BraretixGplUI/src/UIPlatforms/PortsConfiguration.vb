@@ -120,6 +120,7 @@ Public Class PortsConfiguration
         If (lvwInputs.CheckedItems.Count + lvwOutputs.CheckedItems.Count = 0 _
                     AndAlso lvwInputs.Items.Count + lvwOutputs.Items.Count > 0) Then
             MessageBox.Show("At least one input or one output must be visible.", ApplicationInformation.ApplicationName, MessageBoxButtons.OK, MessageBoxIcon.Error)
+            m_Document.FinishBatchUpdate()
             Return
         Else
             ' Reorder inputs and set the new name and visiblitiy of the element
@@ -628,6 +629,9 @@ Public Class PortsConfiguration
             Dim standardFirstIndex As Integer = items.Count
             Dim itemSelectedBefore As ListViewItem = If(list.SelectedItems.Count > 0, list.SelectedItems.Item(0), Nothing)
             Dim currentItemIndex As Integer = 0
+            Dim orderedItems As List(Of ListViewItem) = GetCustomizedOrderedList(items, list, dic)
+            items.Clear()
+            items.AddRange(orderedItems)
             list.Items.Clear()
             dic.Clear()
 
