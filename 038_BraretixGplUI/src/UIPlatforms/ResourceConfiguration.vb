@@ -72,7 +72,7 @@ Partial Public Class ResourceConfiguration
             ' Only the first resource user decides. The result is read again on dispose, and it
             ' must match the value read on load so that BeginBatchUpdate and FinishBatchUpdate
             ' stay paired.
-            If Resource.ResourceUsers.Count > 0 AndAlso TypeOf Resource.ResourceUsers(0).User Is IDynamicIOBlock Then
+            If Resource IsNot Nothing AndAlso Resource.ResourceUsers.Count > 0 AndAlso TypeOf Resource.ResourceUsers(0).User Is IDynamicIOBlock Then
                 Return True
             Else
                 Return False
@@ -397,8 +397,11 @@ Partial Public Class ResourceConfiguration
                 ' The device read runs inside BeginUpdate/EndUpdate. RefreshValue runs after it so
                 ' the controls show the values that were read.
                 Me.Resource.BeginUpdate()
-                Me.Resource.ReadConfigurationFromDevice(Application.DevicePlatform)
-                Me.Resource.EndUpdate()
+                Try
+                    Me.Resource.ReadConfigurationFromDevice(Application.DevicePlatform)
+                Finally
+                    Me.Resource.EndUpdate()
+                End Try
 
                 RefreshValue()
             Catch ex As Exception
