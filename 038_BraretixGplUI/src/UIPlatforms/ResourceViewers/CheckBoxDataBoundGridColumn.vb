@@ -89,8 +89,13 @@ Namespace UIPlatforms.ResourceViewers
         ''' Sets the value of the column in the management objects
         ''' </summary>
         Public Overrides Sub SetValue(resourceWrapper As ResourceWrapper, value As Object)
-            ' Writes always query the resource, whatever DataBoundType is set to.
-            Dim o As Object = ObjectTools.GetObjectFromQuery(resourceWrapper.Resource, Me.m_ObjectQuery, False)
+            ' Writes query the same target as reads, according to DataBoundType.
+            Dim o As Object
+            If (Me.DataBoundType = DataBoundQueryType.UseResourceWrapper) Then
+                o = ObjectTools.GetObjectFromQuery(resourceWrapper, Me.m_ObjectQuery, False)
+            Else
+                o = ObjectTools.GetObjectFromQuery(resourceWrapper.Resource, Me.m_ObjectQuery, False)
+            End If
 
             ' If the query does not yield an ObjectProperty, nothing is written.
             If Not TypeOf (o) Is ObjectProperty Then
