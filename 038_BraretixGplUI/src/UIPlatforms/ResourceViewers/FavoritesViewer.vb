@@ -985,7 +985,12 @@ Namespace UIPlatforms.ResourceViewers
 
             Dim symbolicName As String = favoriteItem.GetName()
             Dim defaultDispayedName As String = favoriteItem.GetDefaultNameToDisplay()
-            Dim formatText As String = If(favoriteItem.GetFormat() Is Nothing = False, favoriteItem.GetFormat.ToString(), String.Empty)
+            Dim formatText As String
+            Try
+              formatText = If(favoriteItem.GetFormat() Is Nothing = False, favoriteItem.GetFormat.ToString(), String.Empty)
+            Catch ex As Exception
+              formatText = ex.Message
+            End Try
             Dim fav_value As String
 
             Try
@@ -1081,11 +1086,11 @@ Namespace UIPlatforms.ResourceViewers
           Next
 
           Try
-            ' Trim removes the final line break. Write errors are logged only, and the user gets
-            ' no message.
+            ' Trim removes the final line break. Write errors are logged and shown to the user.
             System.IO.File.WriteAllText(sfd.FileName, builder.ToString().Trim())
           Catch ex As Exception
             ErrorManager.LogError(ex)
+            MessageBox.Show(ex.Message, ApplicationInformation.ApplicationName, MessageBoxButtons.OK, MessageBoxIcon.Error)
           End Try
         End If
       End Using
