@@ -74,6 +74,7 @@ Namespace UIPlatforms.ResourceViewers.NeuronChip
             If refreshAll Then
                 ' Get the properties of every DataObjects only one time
                 Dim checkedOwners As New List(Of Network.Data.Lon.ILonDataObject)
+                Dim ownerErrors As New Dictionary(Of Network.Data.Lon.ILonDataObject, Exception)
                 Dim readException As Exception = Nothing
 
                 ' CreateResourceWrapper only ever returns a ModeAndValueResourceWrapper or
@@ -90,8 +91,11 @@ Namespace UIPlatforms.ResourceViewers.NeuronChip
                             readException = Nothing
                         Catch ex As Exception
                             readException = ex
+                            ownerErrors(wrapper.ValueField.OwnerEntity) = ex
                         End Try
                         checkedOwners.Add(wrapper.ValueField.OwnerEntity)
+                    ElseIf wrapper.IsValid AndAlso checkedOwners.Contains(wrapper.ValueField.OwnerEntity) Then
+                        ownerErrors.TryGetValue(wrapper.ValueField.OwnerEntity, readException)
                     ElseIf Not wrapper.IsValid Then
                         ' Index is zero-based and the message shows it one-based, e.g. index 4
                         ' reads "number: 5".
