@@ -56,6 +56,7 @@ Namespace UIPlatforms.ResourceViewers.NeuronChip
         Protected Overrides Sub OnBeforeRefresh(ByVal resourceWrappers As List(Of ResourceWrapper), ByVal refreshAll As Boolean)
             If refreshAll Then
                 Dim processedFields As New List(Of Braretix.Network.Data.Lon.IConfigurationPropertyElement)
+                Dim readErrors As New Dictionary(Of Braretix.Network.Data.Lon.IConfigurationPropertyElement, Exception)
 
                 Dim lastException As Exception = Nothing
 
@@ -78,6 +79,9 @@ Namespace UIPlatforms.ResourceViewers.NeuronChip
                                 lastException = e
                             End Try
                             processedFields.Add(CType(rw.ValueField.OwnerEntity, Braretix.Network.Data.Lon.IConfigurationPropertyElement))
+                            readErrors(CType(rw.ValueField.OwnerEntity, Braretix.Network.Data.Lon.IConfigurationPropertyElement)) = lastException
+                        Else
+                            lastException = readErrors(CType(rw.ValueField.OwnerEntity, Braretix.Network.Data.Lon.IConfigurationPropertyElement))
                         End If
 
                         If lastException Is Nothing Then
