@@ -315,7 +315,7 @@ Namespace UIPlatforms.ResourceViewers
         Dim clientLoc = m_ResourceGrid.PointToClient(Cursor.Position)
         Dim hitTest As DataGridView.HitTestInfo = m_ResourceGrid.HitTest(clientLoc.X, clientLoc.Y)
 
-        If Not hitTest Is Nothing AndAlso hitTest.RowIndex >= 0 Then
+        If Not TreeManager Is Nothing AndAlso Not hitTest Is Nothing AndAlso hitTest.RowIndex >= 0 Then
           ' Matches the tree node by reference to the first selected row's resource.
           TreeManager.RequestSelection(TreeManager.FindObject(Of UIPlatforms.Common.Configuration.ObjectTree.DisplayableResource)(Function(obj As UIPlatforms.Common.Configuration.ObjectTree.DisplayableResource) obj.Resource Is m_ResourceGrid.SelectedResourceWrappers(0).Resource))
         End If
