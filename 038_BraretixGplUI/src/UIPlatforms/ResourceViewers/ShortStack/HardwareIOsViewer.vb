@@ -151,18 +151,21 @@ Public Class HardwareIOsViewer
 	Private Sub OnSetHardwareIOName(resourceWrapper As ResourceWrapper, value As Object)
 		If TypeOf resourceWrapper.Resource Is ShortStackHardwareOutputResource Then
 			If CType(resourceWrapper.Resource, ShortStackHardwareOutputResource).SignalType.Value = OutputSignalType.Floating Then
-				' Requires a binary floating output to be the target of at least one relation. The
-				' first relation's source is taken as its pair, and Item(0) throws otherwise.
-				Dim pairRes As ShortStackFloatingOutputResource = CType(resourceWrapper.Resource.GetRelationsAsTarget().Item(0).FromResource, ShortStackFloatingOutputResource)
+				' The first relation's source, if any, is taken as its pair. Without a relation,
+				' only the wrapper name changes.
+				Dim relations As List(Of ResourceRelationship) = resourceWrapper.Resource.GetRelationsAsTarget()
+				If relations.Count > 0 Then
+					Dim pairRes As ShortStackFloatingOutputResource = CType(relations.Item(0).FromResource, ShortStackFloatingOutputResource)
 
-				' The name is also stored on the pair side that matches this index. Close is
-				' checked first. If neither side matches, only the wrapper name changes.
-				If pairRes.CloseOutput.Value = resourceWrapper.Index Then
-					pairRes.CloseOutputName.Value = CType(value, String)
-					pairRes.CloseOutputName.Save()
-				ElseIf pairRes.OpenOutput.Value = resourceWrapper.Index Then
-					pairRes.OpenOutputName.Value = CType(value, String)
-					pairRes.OpenOutputName.Save()
+					' The name is also stored on the pair side that matches this index. Close is
+					' checked first. If neither side matches, only the wrapper name changes.
+					If pairRes.CloseOutput.Value = resourceWrapper.Index Then
+						pairRes.CloseOutputName.Value = CType(value, String)
+						pairRes.CloseOutputName.Save()
+					ElseIf pairRes.OpenOutput.Value = resourceWrapper.Index Then
+						pairRes.OpenOutputName.Value = CType(value, String)
+						pairRes.OpenOutputName.Save()
+					End If
 				End If
 			End If
 		End If
@@ -295,9 +298,13 @@ Public Class HardwareIOsViewer
 	End Sub
 
 	Private Sub OnDeleteFloatingPairClicked(sender As Object, e As EventArgs)
-		' Only the first selected row's pair is deleted. It has the same relation precondition as
-		' renaming.
-		Dim floatingRes As ShortStackFloatingOutputResource = CType(Me.SelectedResourceWrappers(0).Resource.GetRelationsAsTarget.Item(0).FromResource, ShortStackFloatingOutputResource)
+		' Only the first selected row's pair is deleted. Nothing happens when the row has no
+		' pair relation.
+		Dim relations As List(Of ResourceRelationship) = Me.SelectedResourceWrappers(0).Resource.GetRelationsAsTarget
+		If relations.Count = 0 Then
+			Return
+		End If
+		Dim floatingRes As ShortStackFloatingOutputResource = CType(relations.Item(0).FromResource, ShortStackFloatingOutputResource)
 
 		If System.Windows.Forms.MessageBox.Show(My.Resources.UI_Strings.HardwareIOsViewer_DeleteFloatingPairConfirmation,
 				Braretix.Shared.Runtime.ApplicationInformation.ApplicationName,
