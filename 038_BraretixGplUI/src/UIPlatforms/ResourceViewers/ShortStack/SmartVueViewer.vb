@@ -126,7 +126,7 @@ Namespace UIPlatforms.ResourceViewers.ShortStack
 
     Protected Overrides Sub InternalResourcePropertyChanged(ByVal resource As ResourceUsageInfo, ByVal e As Model.PropertyChangedEventArgs)
       ' On a ModelType change, the rows are rebuilt from SupportsInputType.
-      If e.PropertyName = "ModelType" AndAlso Me.ViewMode = ResourceViewMode.UsedOnly Then
+      If e.PropertyName = "ModelType" Then
         Me.RemoveWrappersFromResource(resource)
         Dim wrappers = Me.CreateWrappersFromResource(CType(resource, ShortStackSmartVueModuleResource), False)
         For Each wrapper As ResourceWrapper In wrappers
