@@ -18,8 +18,8 @@ Namespace UIPlatforms.ShortStack.Configuration.ViewModel
 
         Private m_ReadButton As Button
         ''' <summary>
-        ''' Synchronize re-reads the clock by clicking m_ReadButton, so both fields are set together
-        ''' in CustomizePropertyEditor.
+        ''' Synchronize re-reads the clock of the resource it was created for; both fields are set
+        ''' together in CustomizePropertyEditor.
         ''' </summary>
         Private m_SyncButton As Button
 
@@ -89,7 +89,7 @@ Namespace UIPlatforms.ShortStack.Configuration.ViewModel
             ' Writes the local time of this PC (DateTime.Now, not UTC). The device is then read
             ' back, so the field shows the value the device reports.
             CType(resource.ModelResource.DevicePlatform.Device, Network.Data.INetworkObject).GetService(Of ILonService).SetDateTime(System.DateTime.Now)
-            m_ReadButton.PerformClick()
+            ReadDeviceTime(resource)
         End Sub
     End Class
 End Namespace
