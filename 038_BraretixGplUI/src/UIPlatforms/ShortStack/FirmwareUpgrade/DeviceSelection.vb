@@ -230,7 +230,7 @@ Public Class DeviceSelection
             End If
 
             'Don't show context menu if no device is selected and right-click has been made on an empty space.
-            If nweDevice.SelectedNodes.Count = 0 Then
+            If nweDevice.SelectedNodes.Count = 0 AndAlso node Is Nothing Then
                 e.Cancel = True
             End If
 
