@@ -27,7 +27,7 @@ Namespace UIPlatforms.ShortStack
 
 #Region "Private fields"
         Private m_Loading As Boolean
-        Private m_ResourceIndexToBind As Integer
+        Private m_ResourceIndexToBind As Integer = -1
 #End Region 'Private fields
 
 #Region "Override methods"
@@ -44,6 +44,7 @@ Namespace UIPlatforms.ShortStack
                     ' list is rebuilt.
                     m_ResourceIndexToBind = MyBase.LimitedResourceIndex
                     Me.LoadResourcesList()
+                    m_ResourceIndexToBind = -1
                 End If
             ElseIf (e.RowIndex >= 0) Then
                 MyBase.ItemSelected = True
@@ -84,8 +85,8 @@ Namespace UIPlatforms.ShortStack
 
         Protected Overrides Sub AddResourceIndexInView(ByVal index As Integer)
             MyBase.AddResourceIndexInView(index)
-            ' The row just added is the last one, so it is the row for index. Until a delete sets
-            ' m_ResourceIndexToBind, it is 0, so index 0 gets selected.
+            ' The row just added is the last one, so it is the row for index. Outside a delete,
+            ' m_ResourceIndexToBind is -1, so no row gets selected here.
             If m_ResourceIndexToBind = index AndAlso Rows.Count > 0 Then
                 ClearSelection()
                 MyBase.ItemSelected = True
