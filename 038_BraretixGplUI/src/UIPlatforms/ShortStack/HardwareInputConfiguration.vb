@@ -567,6 +567,8 @@ Public Class HardwareInputConfiguration
         Me.bpeFastPulse.ProgrammerVisible = CBool((m_Features And HardwareInputFeatures.FastPulse) = HardwareInputFeatures.FastPulse)
 
         Me.gbOutputConditionning.ProgrammerVisible = False
+
+        Me.peCovIncrement.ProgrammerVisible = True
     End Sub
     Private Sub DisplayInterfaceForTransTable()
         'Selection(show)
@@ -640,6 +642,8 @@ Public Class HardwareInputConfiguration
         Me.bpeFastPulse.ProgrammerVisible = False
 
         Me.gbOutputConditionning.ProgrammerVisible = True
+
+        Me.peCovIncrement.ProgrammerVisible = True
     End Sub
     Private Sub DisplayInterfaceForDigital()
         'Selection(hide)
