@@ -269,7 +269,7 @@ Namespace UIPlatforms.ShortStack
                             If Not application.DevicePlatform.DeviceIsOnline Then
                                 MessageBox.Show("The device is actually offline, the data couldn't be sent to device again.", ApplicationInformation.ApplicationName, MessageBoxButtons.OK, MessageBoxIcon.Error)
                                 ' Nodes after this one are neither saved nor cancelled.
-                                Exit For
+                                Return False
                             End If
                             Try
                                 ' Every node receives the same edited raw value.
@@ -283,9 +283,8 @@ Namespace UIPlatforms.ShortStack
                             End Try
                         Next
 
-                        ' True is returned once the dialog is accepted, even if some nodes failed
-                        ' to save or the loop stopped because the device went offline.
-                        Return True
+                        ' True is returned only when every node was saved.
+                        Return (ex Is Nothing)
                     Else
                         ' When the dialog is cancelled, pending edits are cancelled on every node.
                         For Each nv In nodes
