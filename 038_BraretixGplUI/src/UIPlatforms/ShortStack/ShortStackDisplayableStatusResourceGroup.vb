@@ -28,6 +28,7 @@ Namespace UIPlatforms.ShortStack
                     For Each ownerType As Type In m_OwnerResources
                         If r.GetRelationsAsTarget(ownerType).Count > 0 Then
                             AddResourceToDisplayableObjects(r)
+                            Exit For
                         End If
                     Next
                 End If
