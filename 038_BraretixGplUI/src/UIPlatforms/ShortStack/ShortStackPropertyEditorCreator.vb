@@ -70,9 +70,10 @@ Namespace UIPlatforms.ShortStack
 
 				If Not editorArgs.Cancel AndAlso editorArgs.Editor IsNot Nothing Then
 					RaiseEvent EditorCreated(Me, New EditorCreatedEventArgs(prop, editorArgs.Editor))
+					editor = editorArgs.Editor
+				Else
+					editor = Nothing
 				End If
-
-				editor = editorArgs.Editor
 			Else
 				editor = Nothing
 			End If
