@@ -129,7 +129,7 @@ Partial Public Class ShortStackUnitPropertyEditor
         'Handle the drop down close if opened
         If m_UnitDropDownButton.IsDroppedDown Then
             m_UltraComboEditor.CloseEditorButtonDropDowns()
-        Else
+        ElseIf Not m_UltraComboEditor.ReadOnly Then
             m_UnitDropDownButton.DropDown()
         End If
     End Sub
