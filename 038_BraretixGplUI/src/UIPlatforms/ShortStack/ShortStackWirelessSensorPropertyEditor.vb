@@ -291,8 +291,8 @@ Public Class ShortStackWirelessSensorPropertyEditor
                 ' Create a new tree node 
                 Dim mainNode As New UltraWinTree.UltraTreeNode()
                 mainNode.Tag = deviceInfo
-                ' BringSensorInView finds nodes by this key, so the selected sensor must have been
-                ' added to the tree.
+                ' BringSensorInView finds nodes by this key, so the selected sensor is shown only if
+                ' it was added to the tree.
                 mainNode.Key = deviceInfo.EquipmentProfileValue
                 mainNode.Text = deviceInfo.EquipmentProfile & ": " & deviceInfo.Name
 
@@ -396,8 +396,10 @@ Public Class ShortStackWirelessSensorPropertyEditor
     End Sub
 
     Private Sub BringSensorInView(sensorToDisplay As Model.Configuration.Common.EnOceanDeviceInfo)
-        ' This requires a tree node whose key is the sensor's EquipmentProfileValue.
-        m_SensorTreeView.GetNodeByKey(sensorToDisplay.EquipmentProfileValue).Selected = True
+        ' This looks up the tree node whose key is the sensor's EquipmentProfileValue.
+        Dim lNode As UltraWinTree.UltraTreeNode = m_SensorTreeView.GetNodeByKey(sensorToDisplay.EquipmentProfileValue)
+        If lNode Is Nothing Then Return
+        lNode.Selected = True
         m_SensorTreeView.SelectedNodes(0).BringIntoView()
     End Sub
 
