@@ -192,7 +192,7 @@ Public Class SynchronizationProgress
 
     Private Sub OnSynchronizationProcessFinished(ByVal sender As Object, ByVal e As EventArgs)
         If Me.InvokeRequired Then
-            Me.FindForm.BeginInvoke(New EventHandler(AddressOf OnSynchronizationProcessFinished), sender, e)
+            Me.FindForm.Invoke(New EventHandler(AddressOf OnSynchronizationProcessFinished), sender, e)
             Return
         End If
 
@@ -240,7 +240,7 @@ Public Class SynchronizationProgress
         rtbProcess.ScrollToCaret()
 
         ' Shown only for more than one device, and only after an online device has succeeded.
-        If prgTotal.Maximum > 1 AndAlso m_LastTicksDurationComputed > 0 Then
+        If m_Wizard.GetData(Of WizardData)().SendToMultipleDevices AndAlso prgTotal.Maximum > 1 AndAlso m_LastTicksDurationComputed > 0 Then
             ' Last device duration times devices left, e.g. 90 s with 3 devices left gives 270 s.
             m_LastTotalRemainingTimeComputed = New TimeSpan(m_LastTicksDurationComputed * (prgTotal.Maximum - prgTotal.Value))
             lblTimeRemaining.Text = ConvertTimeSpanToText(m_LastTotalRemainingTimeComputed)
@@ -325,35 +325,43 @@ Public Class SynchronizationProgress
         End If
 
         Dim wizardData = m_Wizard.GetData(Of WizardData)()
-        Dim deviceProject As Project
-        ' When several devices are read into the database, every other device gets its own
-        ' project, loaded from the server in server resolution mode. Otherwise the open project is
-        ' used.
-        If wizardData.SendToMultipleDevices AndAlso wizardData.SynchronizationDirection = SynchronizationDirection.UploadFromDevice AndAlso (Not device Is m_Application.DevicePlatform.Device) Then
-            Using New ProjectResolutionContextInjectionScope(New ProjectResolutionContext(ProjectResolutionMode.Server))
-                deviceProject = devicePlatform.GetProjectFromServer()
-            End Using
-            deviceProject.SetDevicePlatform(devicePlatform)
-        Else
-            deviceProject = m_Application.ProjectManager.Project
-        End If
-        If deviceProject IsNot Nothing Then
-            Dim manager = wizardData.SynchronizationManagerCreator.CreateSynchronizationManager(devicePlatform)
-            manager.SetResourceManager(deviceProject.ResourceManager)
-
-            RunSynchronizationManager(manager)
-            ' SaveProject may replace the manager's resource manager, so the project to dispose is
-            ' taken from the manager.
-            deviceProject = manager.ResourceManager.Project
-        End If
-
-        If disposePlatformAndProjectAtEnd Then
-            ' Never disposes the application's open project.
-            If deviceProject IsNot m_Application.ProjectManager.Project Then
-                deviceProject.Dispose()
+        Dim deviceProject As Project = Nothing
+        Try
+            ' When several devices are read into the database, every other device gets its own
+            ' project, loaded from the server in server resolution mode. Otherwise the open project is
+            ' used.
+            If wizardData.SendToMultipleDevices AndAlso wizardData.SynchronizationDirection = SynchronizationDirection.UploadFromDevice AndAlso (Not device Is m_Application.DevicePlatform.Device) Then
+                Using New ProjectResolutionContextInjectionScope(New ProjectResolutionContext(ProjectResolutionMode.Server))
+                    deviceProject = devicePlatform.GetProjectFromServer()
+                End Using
+                If deviceProject IsNot Nothing Then deviceProject.SetDevicePlatform(devicePlatform)
+            Else
+                deviceProject = m_Application.ProjectManager.Project
             End If
-            devicePlatform.Dispose()
-        End If
+            If deviceProject IsNot Nothing Then
+                Dim manager = wizardData.SynchronizationManagerCreator.CreateSynchronizationManager(devicePlatform)
+                manager.SetResourceManager(deviceProject.ResourceManager)
+
+                RunSynchronizationManager(manager)
+                ' SaveProject may replace the manager's resource manager, so the project to dispose is
+                ' taken from the manager.
+                deviceProject = manager.ResourceManager.Project
+            Else
+                Dim result As New DeviceSynchronizationResult()
+                result.Device = device
+                result.ErrorMessage = String.Format("No project found for device: {0}", device.Path)
+                m_DeviceResults.Add(result)
+            End If
+
+        Finally
+            If disposePlatformAndProjectAtEnd Then
+                ' Never disposes the application's open project.
+                If deviceProject IsNot Nothing AndAlso deviceProject IsNot m_Application.ProjectManager.Project Then
+                    deviceProject.Dispose()
+                End If
+                devicePlatform.Dispose()
+            End If
+        End Try
     End Sub
 
     Private Sub RunSynchronizationManager(manager As SynchronizationManager)
