@@ -309,9 +309,9 @@ Public Class SelectTemplateForm
                         File.Copy(ofdImportTemplate.FileName, targetFile)
                         Dim copiedTemplate As TemplateFile = TemplateManager.CreateTemplate(targetFile)
 
-                        ' This relies on the personal library being the second root, which is true
-                        ' when Load added both libraries.
-                        Dim node As UltraTreeNode = InsertTemplate(copiedTemplate, m_TreeView.Nodes(1))
+                        ' Import is enabled only under the personal library, so the selected
+                        ' folder's root is the personal library root.
+                        Dim node As UltraTreeNode = InsertTemplate(copiedTemplate, m_TreeView.SelectedNodes(0).RootNode)
                         node.Selected = True
                         m_TreeView.ActiveNode = node
                         OnSelectedNodeChanged(node)
