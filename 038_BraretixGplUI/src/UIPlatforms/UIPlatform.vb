@@ -223,6 +223,7 @@ Namespace UIPlatforms
             ' Detaches from the current manager's project. Earlier managers are detached in
             ' OnProjectChanged.
             DeattachShapeEvents(m_Application.ProjectManager)
+            DeattachProjectEvents(m_Application.ProjectManager)
 
             UnregisterAllPlatformTools()
 
@@ -658,11 +659,11 @@ Namespace UIPlatforms
                                     ' CopyTo and written back after the copy.
                                     Dim currentName = deviceResource.Name
                                     selectedResource.CopyTo(deviceResource)
+                                    deviceResource.Name = currentName
                                     deviceResource.Save()
                                     deviceResource.ConfigureDeviceAsync(Application.DevicePlatform)
                                     ' Needed for formats
                                     selectedResource.CopyBlockFormat(DirectCast(obj, Block))
-                                    deviceResource.Name = currentName
                                 Else
                                     MessageBox.Show("The configuration of the selected object cannot be copied from the selected resource since they are not compatible.", ApplicationInformation.ApplicationName, MessageBoxButtons.OK, MessageBoxIcon.Error)
                                 End If
