@@ -57,14 +57,16 @@ Namespace Utils
             If m_Suspended Then Exit Sub
 
             If My.Settings.UseBackgroundCompiler AndAlso m_Worker IsNot Nothing Then
-                ' If the worker is not busy, start the compilation
-                If Not m_Worker.IsBusy Then
-                    m_Worker.RunWorkerAsync()
-                Else
-                    ' A single flag, so several requests during one compilation collapse into one
-                    ' follow-up run.
-                    m_CompilationPending = True
-                End If
+                SyncLock m_Worker
+                    ' If the worker is not busy, start the compilation
+                    If Not m_Worker.IsBusy Then
+                        m_Worker.RunWorkerAsync()
+                    Else
+                        ' A single flag, so several requests during one compilation collapse into one
+                        ' follow-up run.
+                        m_CompilationPending = True
+                    End If
+                End SyncLock
             End If
 
         End Sub
@@ -83,10 +85,11 @@ Namespace Utils
 
         Public Sub CancelActiveCompilation()
 
-            If m_CompilationThread IsNot Nothing Then
+            Dim compilationThread As Thread = m_CompilationThread
+            If compilationThread IsNot Nothing Then
                 ' The abort is caught and reset inside DoWork, whose Finally releases the lock.
                 ' Clearing the pending flag stops the timer from restarting the run.
-                m_CompilationThread.Abort()
+                compilationThread.Abort()
                 m_CompilationThread = Nothing
                 m_CompilationPending = False
             End If
