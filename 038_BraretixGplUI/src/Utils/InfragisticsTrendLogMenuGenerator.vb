@@ -298,7 +298,7 @@ Namespace Utils
                                    ByVal image As Object) As ButtonTool
             Dim button As ButtonTool = AddButtonTool(menu, key, displayName, shortcut, firstInGroup)
 
-            Call Me.SetImageOnTool(button, image)
+            Call Me.SetImageOnTool(If(button, Me.ToolbarManager.Tools.Item(GetKeyValue(key))), image)
             Return button
 
         End Function
@@ -372,7 +372,7 @@ Namespace Utils
                                    ByVal image As Object) As ButtonTool
 
             Dim button As StateButtonTool = AddStateButtonTool(menu, key, displayName, shortcut, firstInGroup)
-            Me.SetImageOnTool(button, image)
+            Me.SetImageOnTool(If(button, Me.ToolbarManager.Tools.Item(GetKeyValue(key))), image)
             Return button
 
         End Function
@@ -393,7 +393,8 @@ Namespace Utils
             If addToToolBar Then
                 tool = DirectCast(Me.Toolbar.Tools.AddTool(GetKeyValue(key)), StateButtonTool)
             End If
-            tool.SharedProps.ToolTipText = displayName
+            Dim sharedTool As ToolBase = If(tool, Me.ToolbarManager.Tools.Item(GetKeyValue(key)))
+            sharedTool.SharedProps.ToolTipText = displayName
 
             Return tool
 
