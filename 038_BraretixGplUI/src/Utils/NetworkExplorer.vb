@@ -33,11 +33,11 @@ Public Class NetworkExplorer
     Public Property AllowMultipleSelection() As Boolean
         Get
             ' The value is read back from the node style, so there is no separate field.
-            Return (Override.NodeStyle = NodeStyle.Standard)
+            Return (Override.NodeStyle = NodeStyle.CheckBox)
         End Get
         Set(ByVal value As Boolean)
             If value Then
-                Override.NodeStyle = NodeStyle.Standard
+                Override.NodeStyle = NodeStyle.CheckBox
             Else
                 Override.NodeStyle = NodeStyle.Default
             End If
