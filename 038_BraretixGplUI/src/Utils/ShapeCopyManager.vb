@@ -16,6 +16,7 @@ Namespace Utils
         Private m_ClipboardSnippetId As Guid
         Private m_LastSnippetIdUsed As Guid
         Private m_ClipboardFileSnippet As IO.FileInfo
+        Private m_ClipboardFileWrapper As SnippetClipboardWrapper
         Private m_DocumentCopySource As IDrawingDocument
         Private m_LastPasteScrollOffset As Point
 
@@ -227,11 +228,12 @@ Namespace Utils
             If Not isSnippetFile Then
                 Return Nothing
             ElseIf m_ClipboardFileSnippet IsNot Nothing AndAlso clipboardFile.FullName = m_ClipboardFileSnippet.FullName AndAlso clipboardFile.LastWriteTimeUtc = m_ClipboardFileSnippet.LastWriteTimeUtc Then
-                Return Nothing
+                Return m_ClipboardFileWrapper
             End If
 
+            m_ClipboardFileWrapper = New SnippetClipboardWrapper(CodeSnippetPlaceHolder.FromFile(clipboardFile.FullName))
             m_ClipboardFileSnippet = clipboardFile
-            Return New SnippetClipboardWrapper(CodeSnippetPlaceHolder.FromFile(clipboardFile.FullName))
+            Return m_ClipboardFileWrapper
         End Function
 
         <Serializable()> _
