@@ -162,13 +162,13 @@ Public Class ShapeLayoutManager
         fromDocument.BeginBatchUpdate()
         Dim spacing As Double = totalSpacing / (shapeCollection.Count - 1)
 
-        Dim currentLocation As Integer = first
+        Dim currentLocation As Double = first
 
         Dim oldBounds As Rectangle, newBounds As Rectangle
         For Each shape As IGraphicalObject In shapeCollection
             oldBounds = shape.Bounds
             shape.Left = currentLocation
-            ' currentLocation is an Integer, so the fractional spacing is rounded at every step.
+            ' currentLocation is a Double, so the fractional spacing carries over from shape to shape.
             currentLocation = currentLocation + (shape.Bounds.Width + spacing)
             newBounds = shape.Bounds
             If newBounds <> oldBounds Then
