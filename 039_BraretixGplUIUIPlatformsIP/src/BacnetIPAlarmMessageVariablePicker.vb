@@ -83,9 +83,9 @@ Public Class BacnetIPAlarmMessageVariablePicker
 
     Protected Overrides Sub OnSelectionChangeCommitted(ByVal e As System.EventArgs)
         MyBase.OnSelectionChangeCommitted(e)
-        ' Acts only on a commit made while the list is open. Index 0 is the prompt and inserts
-        ' nothing.
-        If Not m_InnerChange AndAlso DroppedDown Then
+        ' Acts on any user commit, whether the list is open or closed. Index 0 is the prompt and
+        ' inserts nothing.
+        If Not m_InnerChange Then
             If SelectedIndex > 0 Then
                 Dim p As VariableItem = TryCast(Items(SelectedIndex), VariableItem)
                 If Not p Is Nothing Then
