@@ -58,7 +58,9 @@ Public Class BacnetIPHardwareOutputConfiguration
 
         RemoveHandler Me.Builder.EditorCreator.EditorCreated, AddressOf OnEditorCreated
 
-        RemoveHandler Me.Resource.SignalType.ValueChanged, AddressOf OnSignalTypeChanged
+        If disposing AndAlso Me.Resource IsNot Nothing Then
+            RemoveHandler Me.Resource.SignalType.ValueChanged, AddressOf OnSignalTypeChanged
+        End If
     End Sub
 
     Protected Overrides Sub OnPropertyContainerChanged(oldContainer As IObjectPropertyContainer, newContainer As IObjectPropertyContainer)
