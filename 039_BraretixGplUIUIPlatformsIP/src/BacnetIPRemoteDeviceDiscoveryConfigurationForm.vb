@@ -77,6 +77,7 @@ Public Class BacnetIPRemoteDeviceDiscoveryConfigurationForm
       Me.Parameters.ValidateProperties()
     Catch ex As Exception
       ' Any validation exception keeps the dialog open, whichever way it was closed.
+      MessageBox.Show(ex.Message, Me.Text, MessageBoxButtons.OK, MessageBoxIcon.Warning)
       e.Cancel = True
     End Try
   End Sub
@@ -91,6 +92,13 @@ Public Class BacnetIPRemoteDeviceDiscoveryConfigurationForm
     Application.DoEvents()
 
     If Not ObjectBindingHelper.IsChildInError(Me.pnlEditors) Then
+      Try
+        Me.Parameters.ValidateProperties()
+      Catch ex As Exception
+        MessageBox.Show(ex.Message, Me.Text, MessageBoxButtons.OK, MessageBoxIcon.Warning)
+        Return
+      End Try
+
       ' Set DialogResult.
       Me.DialogResult = DialogResult.OK
 
