@@ -70,6 +70,7 @@ Public Class BacnetIPRemoteDeviceDuplicateForm
       Me.Parameters.ValidateProperties()
     Catch ex As Exception
       ' A failed validation cancels any close, including one after Cancel has reverted the values.
+      MessageBox.Show(Me, ex.Message, Me.Text, MessageBoxButtons.OK, MessageBoxIcon.Error)
       e.Cancel = True
     End Try
   End Sub
@@ -85,6 +86,14 @@ Public Class BacnetIPRemoteDeviceDuplicateForm
 
     ' Nothing is saved while any editor shows an error, and the dialog stays open.
     If Not ObjectBindingHelper.IsChildInError(Me.pnlEditors) Then
+      ' Nothing is saved while the properties fail validation, and the dialog stays open.
+      Try
+        Me.Parameters.ValidateProperties()
+      Catch ex As Exception
+        MessageBox.Show(Me, ex.Message, Me.Text, MessageBoxButtons.OK, MessageBoxIcon.Error)
+        Return
+      End Try
+
       ' Set DialogResult.
       Me.DialogResult = DialogResult.OK
 
