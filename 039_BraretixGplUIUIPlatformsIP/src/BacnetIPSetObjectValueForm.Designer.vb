@@ -75,8 +75,8 @@ Partial Class BacnetIPSetObjectValueForm
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
         Me.CancelButton = Me.btnCancel
         Me.ClientSize = New System.Drawing.Size(350, 272)
-        Me.Controls.Add(Me.pnlButtons)
         Me.Controls.Add(Me.pnlDynamicUI)
+        Me.Controls.Add(Me.pnlButtons)
         Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedDialog
         Me.MaximizeBox = False
         Me.MinimizeBox = False
