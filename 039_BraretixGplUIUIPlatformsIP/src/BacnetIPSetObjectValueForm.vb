@@ -264,9 +264,11 @@ Public Class BacnetIPSetObjectValueForm
                 ValidateReadPropertiesResult(readingResult)
             Catch ex_ As Exception
                 ErrorManager.LogError(ex_)
+                readingResult = Nothing
             End Try
         Catch ex As Exception
             ErrorManager.LogError(ex)
+            readingResult = Nothing
         Finally
             ' When the device is online, the caller never receives Nothing. A failed read
             ' gives an empty dictionary, and defaults apply.
