@@ -63,7 +63,7 @@ Public Class BacnetIPDynamicResourceViewGridRefreshHandler
             If (TypeOf resourceWrapper.Resource Is BacnetIPObjectResource) Then
                 Dim bacnetIPObjectResource As BacnetIPObjectResource = CType(resourceWrapper.Resource, BacnetIPObjectResource)
                 ' Return bacnet object property from m_ResourceViewerColumnRefreshInfo registered value matching resourceWrapper.Resource type keys.
-                For Each propertyId As PropertyIdentifier In GetResourceViewerColumnRefreshInfo(resourceWrapper.Resource.GetType())?.Keys
+                For Each propertyId As PropertyIdentifier In If(GetResourceViewerColumnRefreshInfo(resourceWrapper.Resource.GetType())?.Keys, Enumerable.Empty(Of PropertyIdentifier)())
                     ' Two wrappers with the same object identifier and registered property
                     ' make Add throw ArgumentException.
                     refreshedResources.Add(New ObjectPropertyReference(bacnetIPObjectResource.GetObjectIdentifier(), propertyId), resourceWrapper)
