@@ -52,7 +52,7 @@ Public Class IPDisplayableLogicalTreeFolder
 		Actions.Insert(3, New DisplayableObjectAction("Delete", "Delete", GplApplication.GetApplicationImage("Delete"), AddressOf OnDelete))
 
 		' Inserted from index 4, directly after Delete.
-		Actions.InsertRange(4, {New DisplayableObjectAction("Cut", "Cut", GplApplication.GetApplicationImage("Cut"), AddressOf OnCut) With {.BeginGroup = True}, New DisplayableObjectAction("Copy", "Copy", GplApplication.GetApplicationImage("Copy"), AddressOf OnCopy), New DisplayableObjectAction("Paste", "Paste", GplApplication.GetApplicationImage("Paste"), AddressOf OnPaste)}.Reverse)
+		Actions.InsertRange(4, {New DisplayableObjectAction("Cut", "Cut", GplApplication.GetApplicationImage("Cut"), AddressOf OnCut) With {.BeginGroup = True}, New DisplayableObjectAction("Copy", "Copy", GplApplication.GetApplicationImage("Copy"), AddressOf OnCopy), New DisplayableObjectAction("Paste", "Paste", GplApplication.GetApplicationImage("Paste"), AddressOf OnPaste)})
 
 	End Sub
 
