@@ -197,6 +197,11 @@ Public Class IPDynamicUIEmailRecipientAccountLinkCustomizationHandler
     Private Sub ConfigureRecipientEmailAccount(ByVal recipient As BacnetIPEmailRecipient)
         ' Select the resource in the UI
         Dim resource = DirectCast(ResourceManager.GetResourceInfo(GetType(IPEmailAccountResource), recipient.AccountNumber.Value - 1), IPEmailAccountResource)
+        If resource Is Nothing Then
+            ' No such account: the email account group is selected instead, where one can be created.
+            DynamicUIControl.TreeManager.RequestSelection({DynamicUIControl.TreeManager.FindObject(Of IPDisplayableResourceGroup)(Function(obj) obj.ResourceType Is GetType(IPEmailAccountResource))})
+            Return
+        End If
 
         DynamicUIControl.TreeManager.RequestSelection({DynamicUIControl.TreeManager.FindObject(Of DisplayableResource)(Function(obj) obj.Resource Is resource)})
     End Sub
