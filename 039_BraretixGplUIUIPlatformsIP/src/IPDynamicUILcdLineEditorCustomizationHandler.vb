@@ -45,7 +45,7 @@ Public Class IPDynamicUILcdLineEditorCustomizationHandler
             BooleanEditor.OnText = "B"
             ' The flag appears as the "B" toggle instead of a labelled check box.
             BooleanEditor.DisplayMode = PropertyEditorDisplayMode.Standard
-            BooleanEditor.EditingStyle = BooleanEditingStyle.ComboBox
+            BooleanEditor.EditingStyle = BooleanEditingStyle.CheckBox
         End If
     End Sub
 End Class
