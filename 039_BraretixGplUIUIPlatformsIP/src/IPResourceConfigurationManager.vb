@@ -203,11 +203,11 @@ Public Class IPResourceConfigurationManager
 		If Application.DevicePlatform.SupportsRequirement("VAV") Then
 
 			Dim VAV As DisplayableObjectGroup = New DisplayableObjectGroup(Me, "VAV")
-			' A new resource is requested for each of the three VAV nodes every time this
-			' initializer runs.
-			Dim actuatorPosition As IPDisplayableResource = New IPDisplayableResource(VAV, Application.ProjectManager.Project.ResourceManager.CreateNextResource(GetType(BacnetIPVavActuatorPositionResource), Nothing))
-			Dim actuatorCommand As IPDisplayableResource = New IPDisplayableResource(VAV, Application.ProjectManager.Project.ResourceManager.CreateNextResource(GetType(BacnetIPVavActuatorCommandResource), Nothing))
-			Dim pressureDiffResource As IPDisplayableResource = New IPDisplayableResource(VAV, Application.ProjectManager.Project.ResourceManager.CreateNextResource(GetType(BacnetIPVavDiffPressureResource), Nothing))
+			' Each of the three VAV nodes reuses the project's existing resource, and one is
+			' created only when none exists yet.
+			Dim actuatorPosition As IPDisplayableResource = New IPDisplayableResource(VAV, If(CType(Application.ProjectManager.Project.ResourceManager.GetResources(Of BacnetIPVavActuatorPositionResource)(True).FirstOrDefault(), ResourceUsageInfo), Application.ProjectManager.Project.ResourceManager.CreateNextResource(GetType(BacnetIPVavActuatorPositionResource), Nothing)))
+			Dim actuatorCommand As IPDisplayableResource = New IPDisplayableResource(VAV, If(CType(Application.ProjectManager.Project.ResourceManager.GetResources(Of BacnetIPVavActuatorCommandResource)(True).FirstOrDefault(), ResourceUsageInfo), Application.ProjectManager.Project.ResourceManager.CreateNextResource(GetType(BacnetIPVavActuatorCommandResource), Nothing)))
+			Dim pressureDiffResource As IPDisplayableResource = New IPDisplayableResource(VAV, If(CType(Application.ProjectManager.Project.ResourceManager.GetResources(Of BacnetIPVavDiffPressureResource)(True).FirstOrDefault(), ResourceUsageInfo), Application.ProjectManager.Project.ResourceManager.CreateNextResource(GetType(BacnetIPVavDiffPressureResource), Nothing)))
 
 			VAV.DisplayableObjects.AddRange({actuatorPosition, actuatorCommand, pressureDiffResource})
 			tree.Add(VAV)
@@ -385,11 +385,11 @@ Public Class IPResourceConfigurationManager
 			Dim summary As BacnetIPResourcesSummary = New BacnetIPResourcesSummary(Application, obj)
 
 			If TypeOf obj Is BacnetIPDisplayableNetworkValueResourceGroup Then
-				' The Values summary lists only network values tied to a remote device.
-				summary.FilterDelegate = Function(resource) TypeOf resource Is BacnetIPNetworkValueResource AndAlso CType(resource, BacnetIPNetworkValueResource).GetRemoteDeviceResource() IsNot Nothing
-			ElseIf TypeOf obj Is BacnetIPDisplayableRemoteDeviceResourceGroup Then
-				' The Devices summary lists only network values with no remote device.
+				' The Values summary lists only network values with no remote device.
 				summary.FilterDelegate = Function(resource) TypeOf resource Is BacnetIPNetworkValueResource AndAlso CType(resource, BacnetIPNetworkValueResource).GetRemoteDeviceResource() Is Nothing
+			ElseIf TypeOf obj Is BacnetIPDisplayableRemoteDeviceResourceGroup Then
+				' The Devices summary lists only network values tied to a remote device.
+				summary.FilterDelegate = Function(resource) TypeOf resource Is BacnetIPNetworkValueResource AndAlso CType(resource, BacnetIPNetworkValueResource).GetRemoteDeviceResource() IsNot Nothing
 			End If
 
 			Return summary
