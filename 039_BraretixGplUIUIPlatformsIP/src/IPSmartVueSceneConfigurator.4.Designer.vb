@@ -624,8 +624,8 @@ Partial Class IPSmartVueSceneConfigurator
         Me.tpeSceneMenuText.Location = New System.Drawing.Point(14, 26)
         Me.tpeSceneMenuText.MaxLength = 16
         Me.tpeSceneMenuText.Name = "tpeSceneMenuText"
-        Me.tpeSceneMenuText.ObjectQuery = "Text:"
-        Me.tpeSceneMenuText.PropertyName = "Text"
+        Me.tpeSceneMenuText.ObjectQuery = "Text"
+        Me.tpeSceneMenuText.PropertyName = "Text:"
         Me.tpeSceneMenuText.Size = New System.Drawing.Size(322, 25)
         Me.tpeSceneMenuText.TabIndex = 43
         '
