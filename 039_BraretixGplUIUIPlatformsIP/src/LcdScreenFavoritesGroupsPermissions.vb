@@ -157,6 +157,13 @@ Public Class LcdScreenFavoritesGroupsPermissions
         UpdateEnabled()
     End Sub
 
+    Private Sub LcdScreenFavoritesGroupPermissions_Disposed(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Disposed
+        If m_LcdResource IsNot Nothing Then
+            RemoveHandler m_LcdResource.Users.Value.Inserted, AddressOf OnUserInserted
+            RemoveHandler m_LcdResource.Users.Value.Removed, AddressOf OnUserRemoved
+        End If
+    End Sub
+
     Private Sub UpdateEnabled()
     End Sub
 
