@@ -54,11 +54,11 @@ Namespace IP2
    ' Disposed right after use; a new grid is created for each edit.
    DirectCast(resourceEditor, IDisposable).Dispose()
 
-   ' Integer.MinValue means no row was chosen, and the editor then returns Nothing.
+   ' Integer.MinValue means no row was chosen, and the editor then returns the original value.
    If selectedID > Integer.MinValue Then
      Return selectedID
    Else
-     Return Nothing
+     Return value
    End If
   End Function
 
