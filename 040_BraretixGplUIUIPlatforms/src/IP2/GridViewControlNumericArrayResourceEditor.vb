@@ -174,15 +174,17 @@ Namespace IP2
   ''' highlight background.
   ''' </summary>
   Protected Overrides Sub OnCellFormatting(ByVal e As DataGridViewCellFormattingEventArgs)
-   For Each cell As DataGridViewCell In Me.Rows(e.RowIndex).Cells
-    If TypeOf (cell) Is DataGridViewLinkCell Then
-     If cell.Selected Then
-      CType(cell, DataGridViewLinkCell).LinkColor = SystemColors.HighlightText
-     Else
-      CType(cell, DataGridViewLinkCell).LinkColor = CType(Columns(cell.ColumnIndex), DataGridViewLinkColumn).LinkColor
+   If e.RowIndex >= 0 Then
+    For Each cell As DataGridViewCell In Me.Rows(e.RowIndex).Cells
+     If TypeOf (cell) Is DataGridViewLinkCell Then
+      If cell.Selected Then
+       CType(cell, DataGridViewLinkCell).LinkColor = SystemColors.HighlightText
+      Else
+       CType(cell, DataGridViewLinkCell).LinkColor = CType(Columns(cell.ColumnIndex), DataGridViewLinkColumn).LinkColor
+      End If
      End If
-    End If
-   Next
+    Next
+   End If
 
    MyBase.OnCellFormatting(e)
   End Sub
@@ -311,14 +313,18 @@ Namespace IP2
      CloseDropDown()
      Return True
     Case Keys.Home
-     ClearSelection()
-     Rows(0).Selected = True
-     FirstDisplayedScrollingRowIndex = 0
+     If Rows.Count > 0 Then
+      ClearSelection()
+      Rows(0).Selected = True
+      FirstDisplayedScrollingRowIndex = 0
+     End If
      Return True
     Case Keys.End
-     ClearSelection()
-     Rows(Rows.Count - 1).Selected = True
-     FirstDisplayedScrollingRowIndex = Rows.Count - 1
+     If Rows.Count > 0 Then
+      ClearSelection()
+      Rows(Rows.Count - 1).Selected = True
+      FirstDisplayedScrollingRowIndex = Rows.Count - 1
+     End If
      Return True
     Case Else
      Return MyBase.ProcessDataGridViewKey(e)
