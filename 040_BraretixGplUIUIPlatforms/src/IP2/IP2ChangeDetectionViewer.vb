@@ -1159,8 +1159,6 @@ Namespace IP2
 
                 Else
 
-                    Me.RefreshToolsAvailability()
-
                     ' Temporarily block user interraction.
                     Me.FilterText.Enabled = False
                     Me.TreeViewControl.Enabled = False
@@ -1178,6 +1176,8 @@ Namespace IP2
                             Me.m_ChangeDetectionManager.SynchronizationWorker,
                             WorkerState.Idle,
                             cancel)
+
+                    Me.RefreshToolsAvailability()
 
                     Me.m_FormClosingWaitTask.ContinueWith(
                         Sub(task As System.Threading.Tasks.Task)
@@ -1356,6 +1356,7 @@ Namespace IP2
                         Me.CheckForSynchonizationFailure(syncInfo)
                     Else
                         Me.RegisterSynchonizationInfoEventHandlers(syncInfo)
+                        Me.CheckForSynchonizationFailure(syncInfo)
                     End If
                 Next
             End SyncLock
