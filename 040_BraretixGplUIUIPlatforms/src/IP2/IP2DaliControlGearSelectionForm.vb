@@ -112,9 +112,10 @@ Public Class IP2DaliControlGearSelectionForm : Inherits GenericSelectionForm
 
     Protected Overrides Sub Dispose(disposing As Boolean)
         SelectionPredicate = Nothing
-        ' Assigning Nothing to a WithEvents field detaches its handlers, so later manager events
-        ' no longer reach this disposed form.
+        ' Assigning Nothing to a WithEvents field detaches its handlers, so later manager and
+        ' collection events no longer reach this disposed form.
         m_DiscoveryManager = Nothing
+        m_SelectableControlGears = Nothing
         MyBase.Dispose(disposing)
     End Sub
 
