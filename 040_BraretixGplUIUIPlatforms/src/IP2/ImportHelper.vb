@@ -154,9 +154,9 @@ Namespace IP2
 
             If importHandler Is Nothing Then Throw New InvalidOperationException(String.Format("An import handler cannot be created for type {0}.", objectType.FullName))
             Dim objectsToSelectFrom = GetObjectsToSelectFrom(importHandler)
+            If objectsToSelectFrom Is Nothing Then Return
 
-            ' Also reached when listing threw, because GetObjectsToSelectFrom swallows that
-            ' exception.
+            ' Reached when listing succeeded but returned no objects.
             If objectsToSelectFrom.Count = 0 Then
                 MessageBox.Show("No objects available.", ApplicationInformation.ApplicationName, MessageBoxButtons.OK, MessageBoxIcon.Warning)
                 Return
@@ -186,13 +186,15 @@ Namespace IP2
         End Sub
 
         Private Function GetObjectsToSelectFrom(ByVal handler As ImportHandler) As List(Of Object)
-            ' Starts empty so that a failed listing yields an empty list instead of an exception.
+            ' A failed listing is shown to the user and yields Nothing instead of an exception.
             Dim objects = New List(Of IObjectImportInfo)
 
             Try
                 objects = handler.ListObjects()
             Catch ex As Exception
-                'do not propagate listing exceptions to allow import form creation
+                'do not propagate listing exceptions; the failure is shown to the user instead
+                MessageBox.Show(String.Format("The objects to import could not be listed: {0}", ex.Message), ApplicationInformation.ApplicationName, MessageBoxButtons.OK, MessageBoxIcon.Error)
+                Return Nothing
                 'any real exception during import will still be handled by the worker and properly propagated to the caller
             End Try
             Return objects.Cast(Of Object)().ToList()
