@@ -926,8 +926,8 @@ Namespace IP2
 
             Dim noStatesCount As Integer = (m_ImportProgressTracker.ProgressTotal - m_ImportObjectStatesTracker.StatesCount)
 
-            ' The "not processed" message is skipped whenever its count equals the error count.
-            If noStatesCount > 0 AndAlso noStatesCount <> errorCount Then
+            ' The "not processed" message is shown whenever some objects ended with no state.
+            If noStatesCount > 0 Then
                 MessageBox.Show(String.Format("{0} {1} not been processed.", noStatesCount, If(noStatesCount > 1, "objects have", "object has")), ApplicationInformation.ApplicationName, MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             End If
         End Sub
