@@ -49,6 +49,35 @@ Public Class GfxCustomBlockTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub AnExportedInputMovedDownInConfigurePortsKeepsItsPlaceAfterASearchIsTypedAndCleared()
+        Using main As New Forms.Main()
+            main.Show()
+            Application.DoEvents()
+            Dim add As Add = Nothing, multiply As Multiply = Nothing
+            Dim controller = OpenCustomBlockOfAddAndMultiply(main, add, multiply)
+            Dim custom = CType(controller.Document, CompositeBlock)
+            Dim first = controller.CreateExportedInput(CType(add.InputPorts(0), IInputPort))
+            Dim second = controller.CreateExportedInput(CType(add.InputPorts(1), IInputPort))
+            Dim app = CType(GetType(Forms.Main).GetField("m_MainUI", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(main), GplApplication)
+            app.ProjectManager.ActivateDocument(custom.Document) ' Configure Ports... on the custom block of the sheet
+            Using dialog As New UIPlatforms.PortsConfiguration() With {.Application = app, .Document = CType(app.ProjectManager.ActiveDocument, Documents.DrawingDocumentController), .Block = custom}
+                dialog.Show()
+                Application.DoEvents()
+                Dim inputs = CType(dialog.Controls.Find("lvwInputs", True).Single(), ListView)
+                Assert.Equal(first.DisplayName, inputs.Items(0).Text)
+                inputs.Items(0).Selected = True
+                GetType(UIPlatforms.PortsConfiguration).GetField("m_SelectedListView", BindingFlags.Instance Or BindingFlags.NonPublic).SetValue(dialog, inputs) ' the list has the focus
+                GetType(UIPlatforms.PortsConfiguration).GetMethod("MoveSelectedItemDown", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(dialog, Nothing)
+                Dim search = dialog.Controls.Find("m_InputSearchBox", True).Single()
+                search.Text = second.DisplayName.Substring(0, 1)
+                search.Text = String.Empty
+                CType(dialog.Controls.Find("btnOK", True).Single(), Button).PerformClick()
+            End Using
+            Assert.Equal(New IPort() {second, first}, custom.InputPorts.Cast(Of IPort)().Take(2))
+        End Using
+    End Sub
+
     ''' <summary>Encapsulates Add → Multiply of a new project's sheet in a custom block and opens it, as View Content... does.</summary>
     Friend Shared Function OpenCustomBlockOfAddAndMultiply(main As Forms.Main, ByRef add As Add, ByRef multiply As Multiply) As Documents.DrawingDocumentController
         Dim app = CType(GetType(Forms.Main).GetField("m_MainUI", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(main), GplApplication)
