@@ -96,8 +96,9 @@ Namespace UIPlatforms.ResourceViewers.Bacnet
     Private Sub OnSetHardwareIOName(resourceWrapper As ResourceWrapper, value As Object)
       ' A floating output's name is also kept on the matching temporary output of its pair, both
       ' ObjectName and Name, and saved there. The match is by index against CloseOutput and then
-      ' OpenOutput. If neither matches, only the wrapper name below changes.
-      If TypeOf resourceWrapper.Resource Is BacnetHardwareOutputResource AndAlso DirectCast(resourceWrapper.Resource, BacnetHardwareOutputResource).SignalType.Value = OutputSignalType.Floating Then
+      ' OpenOutput. If neither matches, or the output has no pair yet, only the wrapper name below
+      ' changes.
+      If TypeOf resourceWrapper.Resource Is BacnetHardwareOutputResource AndAlso DirectCast(resourceWrapper.Resource, BacnetHardwareOutputResource).SignalType.Value = OutputSignalType.Floating AndAlso resourceWrapper.Resource.GetRelationsAsTarget().Count > 0 Then
         ' The first relation where this output is the target is taken as its floating pair.
         ' OnGetHardwareIOName reads relations(0) the same way.
         Dim floatingObject As BacnetFloatingOutputResource = DirectCast(resourceWrapper.Resource.GetRelationsAsTarget()(0).FromResource, BacnetFloatingOutputResource)
@@ -242,6 +243,8 @@ Namespace UIPlatforms.ResourceViewers.Bacnet
     End Sub
 
     Private Sub OnDeleteFloatingPairClicked(ByVal sender As Object, ByVal e As EventArgs)
+      ' Nothing happens when the selected row's output has no pair yet.
+      If MyBase.SelectedResourceWrappers(0).Resource.GetRelationsAsTarget().Count = 0 Then Return
       'Get the floating pair from the selected row's hardware output resource
       Dim floatingPair As BacnetFloatingOutputResource = DirectCast(MyBase.SelectedResourceWrappers(0).Resource.GetRelationsAsTarget()(0).FromResource, BacnetFloatingOutputResource)
       ' No is the default button, so pressing Enter does not delete the pair.
