@@ -15,6 +15,9 @@ Namespace UI.UIPlatforms.IP.MBus
 
     Private m_RegisteredResources As New HashSet(Of MBusDeviceResource)
 
+    ' One font shared by every "Select device..." link.
+    Private Shared ReadOnly s_LinkFont As New Drawing.Font("Tahoma", 8)
+
     Public Overrides ReadOnly Property CustomizesPropertyEditors() As Boolean
       Get
         Return True
@@ -108,7 +111,7 @@ Namespace UI.UIPlatforms.IP.MBus
             lnklbl.AutoSize = True
             lnklbl.Cursor = Cursors.Hand
             lnklbl.Text = "Select device..."
-            lnklbl.Font = New Drawing.Font("Tahoma", 8)
+            lnklbl.Font = s_LinkFont
             lnklbl.LinkColor = Drawing.Color.CornflowerBlue
             lnklbl.Enabled = True
 
