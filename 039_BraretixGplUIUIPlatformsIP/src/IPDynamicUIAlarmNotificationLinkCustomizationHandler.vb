@@ -55,6 +55,8 @@ Public Class IPDynamicUIAlarmNotificationLinkCustomizationHandler
     End Property
 
     Private m_CustomizedEditorInfos As New Dictionary(Of PropertyEditor, EditorCustomizationInfo)
+    ' One font shared by every "Configure..." link.
+    Private Shared ReadOnly s_LinkFont As New Font("Tahoma", 8)
     Private ReadOnly Property CustomizedEditorInfos As Dictionary(Of PropertyEditor, EditorCustomizationInfo)
         Get
             Return m_CustomizedEditorInfos
@@ -102,7 +104,7 @@ Public Class IPDynamicUIAlarmNotificationLinkCustomizationHandler
                 configLink.AutoSize = True
                 configLink.Cursor = Cursors.Hand
                 configLink.Text = "Configure..."
-                configLink.Font = New Font("Tahoma", 8)
+                configLink.Font = s_LinkFont
                 configLink.LinkColor = Color.CornflowerBlue
                 ' NotificationClass is used directly as the resource index, so 0 is a valid
                 ' class and only negative values mean none is linked. This differs from the
