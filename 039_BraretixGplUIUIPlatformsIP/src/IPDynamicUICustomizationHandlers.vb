@@ -39,6 +39,9 @@ Public Class IPDynamicUIAlarmFaultConfigLinkCustomizationHandler : Inherits Dyna
 
     Private m_CustomizedEditorInfos As New Dictionary(Of PropertyEditor, EditorCustomizationInfo)
 
+    ' One font shared by every "Configure values..." link.
+    Private Shared ReadOnly s_LinkFont As New Drawing.Font("Tahoma", 8)
+
 #End Region
 
 #Region "Construction"
@@ -101,7 +104,7 @@ Public Class IPDynamicUIAlarmFaultConfigLinkCustomizationHandler : Inherits Dyna
                 linkLabel.AutoSize = True
                 linkLabel.Cursor = Cursors.Hand
                 linkLabel.Text = "Configure values..."
-                linkLabel.Font = New Drawing.Font("Tahoma", 8)
+                linkLabel.Font = s_LinkFont
                 linkLabel.LinkColor = Drawing.Color.CornflowerBlue
                 ' This is only the initial state. Later changes to Enabled reach the link
                 ' through OnAlarmEnabledChanged.
