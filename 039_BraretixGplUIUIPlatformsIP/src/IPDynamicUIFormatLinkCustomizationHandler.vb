@@ -9,6 +9,9 @@ Imports Braretix.Shared.Properties
 
 Public Class IPDynamicUIFormatLinkCustomizationHandler
     Inherits DynamicUICustomizationHandler
+    ' One font shared by every "Configure..." link.
+    Private Shared ReadOnly s_LinkFont As New Drawing.Font("Tahoma", 8)
+
     ''' <summary>
     ''' Property editors only; group controls are left to the default UI.
     ''' </summary>
@@ -69,7 +72,7 @@ Public Class IPDynamicUIFormatLinkCustomizationHandler
                 lnkLabel.AutoSize = True
                 lnkLabel.Cursor = Cursors.Hand
                 lnkLabel.Text = "Configure..."
-                lnkLabel.Font = New Drawing.Font("Tahoma", 8)
+                lnkLabel.Font = s_LinkFont
                 lnkLabel.LinkColor = Drawing.Color.CornflowerBlue
                 lnkLabel.Enabled = True
                 ' The lambda captures this resource and property. Each click edits the owner
