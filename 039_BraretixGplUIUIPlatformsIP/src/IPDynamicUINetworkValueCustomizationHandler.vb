@@ -33,6 +33,9 @@ Public Class IPDynamicUINetworkValueCustomizationHandler
     ''' </summary>
     Private m_RegisteredResources As New HashSet(Of BacnetIPNetworkValueResource)
 
+    ' One font shared by every link label.
+    Private Shared ReadOnly s_LinkFont As New Drawing.Font("Tahoma", 8)
+
     Public Overrides Sub Dispose()
         If Not Me.IsDisposed Then
             ' ToList iterates a copy, because UnregisterResourceHandlers removes entries from
@@ -106,7 +109,7 @@ Public Class IPDynamicUINetworkValueCustomizationHandler
             .AutoSize = True,
             .Cursor = Cursors.Hand,
             .Text = linkText,
-            .Font = New Drawing.Font("Tahoma", 8),
+            .Font = s_LinkFont,
             .LinkColor = Drawing.Color.CornflowerBlue,
             .Enabled = True
         }
