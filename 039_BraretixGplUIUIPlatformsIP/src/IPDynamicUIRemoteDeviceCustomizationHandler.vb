@@ -23,6 +23,9 @@ Imports Braretix.Shared.Runtime
 Public Class IPDynamicUIRemoteDeviceCustomizationHandler
     Inherits DynamicUICustomizationHandler
 
+    ' One font shared by every link label.
+    Private Shared ReadOnly s_LinkFont As New Drawing.Font("Tahoma", 8)
+
     Public Sub New(dynamicUIControl As PropertyContainerDynamicUI)
         MyBase.New(dynamicUIControl)
     End Sub
@@ -65,7 +68,7 @@ Public Class IPDynamicUIRemoteDeviceCustomizationHandler
             .AutoSize = True,
             .Cursor = Cursors.Hand,
             .Text = linkText,
-            .Font = New Drawing.Font("Tahoma", 8),
+            .Font = s_LinkFont,
             .LinkColor = Drawing.Color.CornflowerBlue,
             .Enabled = True
         }
