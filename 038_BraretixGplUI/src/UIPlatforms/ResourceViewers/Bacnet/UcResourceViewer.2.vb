@@ -161,17 +161,14 @@ Namespace UIPlatforms.ResourceViewers.Bacnet
 
     Protected Overrides Sub InternalResourcePropertyChanged(resource As Model.Configuration.ResourceUsageInfo, e As Model.PropertyChangedEventArgs)
       Dim resourceWrappers As List(Of ResourceWrapper)
-      ' After a ModelType change in UsedOnly mode, the rows are rebuilt so they again follow
-      ' SupportsInputType.
+      ' After a ModelType change, the rows are rebuilt so they again follow SupportsInputType.
       If e.PropertyName = "ModelType" Then
-        If (ViewMode = ResourceViewMode.UsedOnly) Then
-          RemoveWrappersFromResource(resource)
+        RemoveWrappersFromResource(resource)
 
-          resourceWrappers = CreateWrappersFromResource(DirectCast(resource, Model.Configuration.Bacnet.BacnetSmartVueModuleResource), False)
-          For Each _resourceWrapper As ResourceWrapper In resourceWrappers
-            MyBase.AddResourceWrapperInView(_resourceWrapper)
-          Next
-        End If
+        resourceWrappers = CreateWrappersFromResource(DirectCast(resource, Model.Configuration.Bacnet.BacnetSmartVueModuleResource), False)
+        For Each _resourceWrapper As ResourceWrapper In resourceWrappers
+          MyBase.AddResourceWrapperInView(_resourceWrapper)
+        Next
       End If
 
       ' A module has one row per input type, so every bound row with the same type and Index is
