@@ -201,7 +201,7 @@ Public Class DeviceSelection
             End If
 
             ' the user cliked outside a node.
-            If nweDevice.SelectedNodes.Count = 0 Then
+            If nweDevice.SelectedNodes.Count = 0 AndAlso currentNode Is Nothing Then
                 e.Cancel = True
             End If
 
