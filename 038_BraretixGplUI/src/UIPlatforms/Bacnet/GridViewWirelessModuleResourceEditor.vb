@@ -8,9 +8,9 @@ Namespace UIPlatforms.Bacnet
 
         Private m_Loading As Boolean
         ''' <summary>
-        ''' Holds the index to select while the list reloads. It is zero until a delete sets it.
+        ''' Holds the index to select while the list reloads. It is -1 until a delete sets it.
         ''' </summary>
-        Private m_ResourceIndexToBind As Integer
+        Private m_ResourceIndexToBind As Integer = -1
 
 #End Region
 
