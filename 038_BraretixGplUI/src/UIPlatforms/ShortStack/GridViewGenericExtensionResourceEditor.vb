@@ -94,7 +94,7 @@ Public Class GridViewGenericExtensionResourceEditor
 
 #Region " PRIVATE VARIABLES "
     Private m_Loading As Boolean
-    Private m_ResourceIndexToBind As Integer
+    Private m_ResourceIndexToBind As Integer = -1
 #End Region
 
 End Class
