@@ -38,7 +38,7 @@ Public Class GridViewGenericExtensionResourceEditor
     End Sub
 
     Private m_Loading As Boolean
-    Private m_ResourceIndexToBind As Integer
+    Private m_ResourceIndexToBind As Integer = -1
 
     ''' <summary>
     ''' Left empty so the base class adds no number column of its own.
