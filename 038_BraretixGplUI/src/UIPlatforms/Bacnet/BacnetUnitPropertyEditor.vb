@@ -147,7 +147,7 @@ Public Partial Class BacnetUnitPropertyEditor
         Handles m_UltraComboEditor.MouseDown
         If m_UnitDropDownButton.IsDroppedDown Then
             m_UltraComboEditor.CloseEditorButtonDropDowns()
-        Else
+        ElseIf Not m_UltraComboEditor.ReadOnly Then
             m_UnitDropDownButton.DropDown()
         End If
     End Sub
