@@ -125,7 +125,7 @@ Public Class ShortStackWirelessSensorPropertyEditor
     Private Sub UltraComboEditor_MouseDown(sender As Object, e As MouseEventArgs) Handles m_UltraComboEditor.MouseDown
         If m_SensorDropDownButton.IsDroppedDown Then
             m_UltraComboEditor.CloseEditorButtonDropDowns()
-        Else
+        ElseIf Not m_UltraComboEditor.ReadOnly Then
             ' We need to set back the width of the drop dow list
             m_SensorTreeView.Width = EditingControlDropDownWidth
             ' Reopen the drop down list
