@@ -153,7 +153,7 @@ Inherits Braretix.Network.Win.PropertyEditor
     ' Clicking anywhere on the combo toggles the sensor tree.
     If m_SensorDropDownButton.IsDroppedDown Then
       m_UltraComboEditor.CloseEditorButtonDropDowns()
-    Else
+    ElseIf Not m_UltraComboEditor.ReadOnly Then
       m_SensorDropDownButton.DropDown()
     End If
   End Sub
@@ -404,7 +404,9 @@ Inherits Braretix.Network.Win.PropertyEditor
 
   Private Sub BringSensorInView(ByVal sensorToDisplay As EnOceanDeviceInfo)
     ' The node is found by EquipmentProfileValue, the key set in AddSensorsToTree.
-    m_SensorTreeView.GetNodeByKey(sensorToDisplay.EquipmentProfileValue).Selected = True
+    Dim sensorNode As UltraTreeNode = m_SensorTreeView.GetNodeByKey(sensorToDisplay.EquipmentProfileValue)
+    If sensorNode Is Nothing Then Return
+    sensorNode.Selected = True
     m_SensorTreeView.SelectedNodes(0).BringIntoView()
   End Sub
 
