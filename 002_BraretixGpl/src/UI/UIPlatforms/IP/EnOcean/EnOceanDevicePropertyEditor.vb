@@ -195,7 +195,7 @@ Namespace UI.UIPlatforms.IP.EnOcean
             ' click closes it.
             If m_SensorDropDownButton.IsDroppedDown Then
                 m_UltraComboEditor.CloseEditorButtonDropDowns()
-            Else
+            ElseIf Not m_UltraComboEditor.ReadOnly Then
                 m_SensorDropDownButton.DropDown()
             End If
         End Sub
