@@ -722,8 +722,8 @@ Namespace UIPlatforms.Bacnet
             tpeSceneMenuText.Location = New System.Drawing.Point(14, 26)
             tpeSceneMenuText.MaxLength = 16
             tpeSceneMenuText.Name = "tpeSceneMenuText"
-            tpeSceneMenuText.ObjectQuery = "Text:"
-            tpeSceneMenuText.PropertyName = "Text"
+            tpeSceneMenuText.ObjectQuery = "Text"
+            tpeSceneMenuText.PropertyName = "Text:"
             tpeSceneMenuText.Size = New System.Drawing.Size(322, 25)
             tpeSceneMenuText.TabIndex = 43
             utabValueRegister.Controls.Add(ogbValueRegister)
