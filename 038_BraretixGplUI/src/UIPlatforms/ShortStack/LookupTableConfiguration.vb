@@ -222,8 +222,9 @@ Partial Public Class LookupTableConfiguration
     End Sub
 
     Private Sub ValidateOrder()
-        ' With fewer than 2 valid rows, no errors are set or cleared.
-        If CalculateNumberOfValidRow() >= 2 Then
+        ' With fewer than 2 valid rows and every later row shown at zero, no errors are set or
+        ' cleared.
+        If CalculateNumberOfValidRow() >= 2 OrElse m_LookupTable.Entries.Take(m_PanelNumberOfRows).Skip(1).Any(Function(entry) entry.XValue.Value <> 0) Then
 
             Dim noe = DirectCast(m_InputEditors(1), NumericPropertyEditor)
 
@@ -422,13 +423,12 @@ Partial Public Class LookupTableConfiguration
                         For i As Integer = 0 To m_PanelNumberOfRows - 1
                             xmlWriter.WriteStartElement("Entry")
                             xmlWriter.WriteStartAttribute("x")
-                            ' The invariant "#,##0.#0" format writes 1234.5 as "1,234.50".
-                            ' Double.Parse in ImportFile accepts the group separator, so the value
-                            ' reads back intact.
-                            xmlWriter.WriteValue(String.Format(System.Globalization.CultureInfo.InvariantCulture, "{0:#,##0.#0}", m_LookupTable.Entries(i).XValue.Value))
+                            ' The invariant "R" format writes 1234.5 as "1234.5". Double.Parse in
+                            ' ImportFile reads this round-trip form, so the value reads back intact.
+                            xmlWriter.WriteValue(String.Format(System.Globalization.CultureInfo.InvariantCulture, "{0:R}", m_LookupTable.Entries(i).XValue.Value))
                             xmlWriter.WriteEndAttribute()
                             xmlWriter.WriteStartAttribute("y")
-                            xmlWriter.WriteValue(String.Format(System.Globalization.CultureInfo.InvariantCulture, "{0:#,##0.#0}", m_LookupTable.Entries(i).YValue.Value))
+                            xmlWriter.WriteValue(String.Format(System.Globalization.CultureInfo.InvariantCulture, "{0:R}", m_LookupTable.Entries(i).YValue.Value))
                             xmlWriter.WriteEndAttribute()
                             xmlWriter.WriteEndElement()
                         Next
