@@ -235,8 +235,9 @@ Public Class LookupTableConfiguration
     ''' Revalidates all input numeric editors to ensure they are in correct order
     ''' </summary>
     Private Sub ValidateOrder()
-        ' With fewer than two valid rows there is nothing to compare.
-        If CalculateNumberOfValidRow() >= 2 Then
+        ' With fewer than two valid rows and every later row shown at zero there is nothing to
+        ' compare.
+        If CalculateNumberOfValidRow() >= 2 OrElse m_LookupTable.Entries.Take(m_PanelNumberOfRows).Skip(1).Any(Function(entry) entry.XValue.Value <> 0) Then
             Dim editor1 As NumericPropertyEditor
             Dim editor2 As NumericPropertyEditor
 
@@ -450,14 +451,12 @@ Public Class LookupTableConfiguration
                             For i As Integer = 0 To m_PanelNumberOfRows - 1
                                 XMLWriter.WriteStartElement("Entry")
                                 XMLWriter.WriteStartAttribute("x")
-                                ' Written with the invariant culture, two decimals and group
-                                ' separators. Example: 1234.5 becomes "1,234.50", which
-                                ' Double.Parse reads back because its default style allows
-                                ' thousands separators.
-                                XMLWriter.WriteValue(String.Format(CultureInfo.InvariantCulture, "{0:#,##0.#0}", m_LookupTable.Entries(i).XValue.Value))
+                                ' Written with the invariant culture in round-trip form. Example:
+                                ' 1234.5 becomes "1234.5", which Double.Parse reads back intact.
+                                XMLWriter.WriteValue(String.Format(CultureInfo.InvariantCulture, "{0:R}", m_LookupTable.Entries(i).XValue.Value))
                                 XMLWriter.WriteEndAttribute()
                                 XMLWriter.WriteStartAttribute("y")
-                                XMLWriter.WriteValue(String.Format(CultureInfo.InvariantCulture, "{0:#,##0.#0}", m_LookupTable.Entries(i).YValue.Value))
+                                XMLWriter.WriteValue(String.Format(CultureInfo.InvariantCulture, "{0:R}", m_LookupTable.Entries(i).YValue.Value))
                                 XMLWriter.WriteEndAttribute()
                                 XMLWriter.WriteEndElement()
                             Next
