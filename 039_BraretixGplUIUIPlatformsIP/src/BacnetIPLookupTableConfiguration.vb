@@ -243,8 +243,9 @@ Public Class BacnetIPLookupTableConfiguration
             End If
         End If
 
-        ' With fewer than two used rows the editors' errors are left as they are.
-        If iValidRows >= 2 Then
+        ' With fewer than two used rows and every later row shown at zero the editors' errors are
+        ' left as they are.
+        If iValidRows >= 2 OrElse m_LookupTable.Entries.Value.Take(m_PanelNumberOfRows).Skip(1).Any(Function(entry) entry.XValue.Value <> 0) Then
             li_Editor = CType(m_InputEditors.Item(1), NumericPropertyEditor)
             li_Editor.CustomError = String.Empty
 
@@ -489,12 +490,12 @@ Public Class BacnetIPLookupTableConfiguration
                                 For i As Integer = 0 To m_PanelNumberOfRows - 1
                                     .WriteStartElement("Entry")
                                     .WriteStartAttribute("x")
-                                    ' Two decimals with group separators of the current
-                                    ' culture, so 1234.5 is written as "1,234.50" under en-US.
-                                    .WriteValue(String.Format("{0:#,##0.#0}", m_LookupTable.Entries.Value.Item(i).XValue.Value))
+                                    ' Round-trip form in the current culture, so 1234.5 is
+                                    ' written as "1234.5" under en-US.
+                                    .WriteValue(String.Format("{0:R}", m_LookupTable.Entries.Value.Item(i).XValue.Value))
                                     .WriteEndAttribute()
                                     .WriteStartAttribute("y")
-                                    .WriteValue(String.Format("{0:#,##0.#0}", m_LookupTable.Entries.Value.Item(i).YValue.Value))
+                                    .WriteValue(String.Format("{0:R}", m_LookupTable.Entries.Value.Item(i).YValue.Value))
                                     .WriteEndAttribute()
                                     .WriteEndElement()
                                 Next
