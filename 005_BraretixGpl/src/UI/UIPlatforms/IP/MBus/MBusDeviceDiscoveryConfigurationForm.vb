@@ -42,6 +42,7 @@ Public Class MBusDeviceDiscoveryConfigurationForm
       m_Parameters.ValidateProperties()
     Catch ex As Exception
       ' Any validation exception keeps the dialog open.
+      MessageBox.Show(ex.Message, Me.Text, MessageBoxButtons.OK, MessageBoxIcon.Warning)
       e.Cancel = True
     End Try
   End Sub
@@ -52,6 +53,12 @@ Public Class MBusDeviceDiscoveryConfigurationForm
     Application.DoEvents()
 
     If Not ObjectBindingHelper.IsChildInError(Me.pnlEditors) Then
+      Try
+        m_Parameters.ValidateProperties()
+      Catch ex As Exception
+        MessageBox.Show(ex.Message, Me.Text, MessageBoxButtons.OK, MessageBoxIcon.Warning)
+        Return
+      End Try
       Me.DialogResult = DialogResult.OK
       m_Parameters.Save()
       Me.Close()
