@@ -308,8 +308,8 @@ Namespace IP2
 
   Protected Overrides Function ProcessDataGridViewKey(ByVal e As KeyEventArgs) As Boolean
    Select Case e.KeyCode
-    ' Closing here does not set ItemSelected, so EditValue returns Integer.MinValue.
     Case Keys.Enter
+     ItemSelected = True
      CloseDropDown()
      Return True
     Case Keys.Home
