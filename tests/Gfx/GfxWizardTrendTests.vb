@@ -60,6 +60,45 @@ Public Class GfxWizardTrendTests
     End Sub
 
     <Fact>
+    Public Sub SynchronizingSeveralDevicesTakesTheDevicesCheckedInTheNetworkExplorer()
+        WithController1(
+            Sub(main, app)
+                app.DevicePlatform.WorkOffline = True ' Work Offline: the wizard offers several devices, none chosen yet
+                Dim taken As List(Of IDevice) = Nothing
+                Dim messages As New List(Of String)
+                main.BeginInvoke(New MethodInvoker(
+                    Sub()
+                        Dim wizard = Application.OpenForms.OfType(Of UIPlatforms.Synchronization.Synchronization)().Single()
+                        Dim page = FindVisible(Of UIPlatforms.Synchronization.Selection)(wizard)
+                        main.BeginInvoke(New MethodInvoker(
+                            Sub()
+                                Dim dialog = Application.OpenForms.OfType(Of SelectDeviceMultiple)().Single()
+                                Dim tree = CType(dialog.Controls.Find("utwNetwork", True).Single(), NetworkExplorer)
+                                tree.Nodes(0).Nodes(0).Nodes.Cast(Of Infragistics.Win.UltraWinTree.UltraTreeNode)().Single(Function(n) n.Text = "Controller1").Selected = True
+                                GetType(Control).GetMethod("OnKeyDown", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(tree, {New KeyEventArgs(Keys.Space)}) ' checks it
+                                main.BeginInvoke(New MethodInvoker(
+                                    Sub() ' a message OK shows is closed, and the dialog with it
+                                        For Each shown In Application.OpenForms.OfType(Of Form)().Where(Function(f) f.Modal AndAlso f IsNot dialog AndAlso f IsNot wizard).ToList()
+                                            messages.Add(shown.Text)
+                                            shown.Close()
+                                            dialog.Close()
+                                        Next
+                                    End Sub))
+                                CType(dialog.Controls.Find("OK_Button", True).Single(), System.Windows.Forms.Button).PerformClick()
+                            End Sub))
+                        Dim link = CType(page.Controls.Find("lnkSelectDevices", True).Single(), LinkLabel)
+                        GetType(LinkLabel).GetMethod("OnLinkClicked", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(link, {New LinkLabelLinkClickedEventArgs(link.Links(0))}) ' "Select Devices..."
+                        taken = CType(GetType(UIPlatforms.Synchronization.Selection).GetField("m_SelectedDevices", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(page), List(Of IDevice))
+                        wizard.Close()
+                    End Sub))
+                app.Synchronize(main)
+
+                Assert.Empty(messages) ' no "No device has been selected."
+                Assert.Equal({"Controller1"}, taken.Select(Function(d) d.Name))
+            End Sub)
+    End Sub
+
+    <Fact>
     Public Sub ALiveTrendLogBlockShowsItsChart()
         WithController1(
             Sub(main, app)
