@@ -90,12 +90,7 @@ Namespace UIPlatforms.ResourceViewers
         ''' </summary>
         Public Overrides Sub SetValue(resourceWrapper As ResourceWrapper, value As Object)
             ' Writes query the same target as reads, according to DataBoundType.
-            Dim o As Object
-            If (Me.DataBoundType = DataBoundQueryType.UseResourceWrapper) Then
-                o = ObjectTools.GetObjectFromQuery(resourceWrapper, Me.m_ObjectQuery, False)
-            Else
-                o = ObjectTools.GetObjectFromQuery(resourceWrapper.Resource, Me.m_ObjectQuery, False)
-            End If
+            Dim o As Object = ObjectTools.GetObjectFromQuery(If(Me.DataBoundType = DataBoundQueryType.UseResourceWrapper, CObj(resourceWrapper), resourceWrapper.Resource), Me.m_ObjectQuery, False)
 
             ' If the query does not yield an ObjectProperty, nothing is written.
             If Not TypeOf (o) Is ObjectProperty Then
