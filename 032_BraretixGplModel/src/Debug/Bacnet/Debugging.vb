@@ -191,13 +191,13 @@ Namespace Debug.Bacnet
 
         Public Overrides Sub StopDebugging()
             Dim stopping As Boolean
+            ' Clearing m_Active first keeps a concurrent SendStartDebugMessage from restarting
+            ' the timer.
             SyncLock Me.m_StateLock
                 stopping = Me.m_Active
                 Me.m_Active = False
             End SyncLock
             If stopping Then
-                ' Clearing m_Active first keeps a concurrent SendStartDebugMessage from restarting
-                ' the timer.
                 Me.m_Paused = False
 
                 Me.m_KeepAliveTimer.Stop()
