@@ -6,38 +6,28 @@ Namespace Platforms.ShortStack
     Public Class ShortStackDeviceExtensionInfoManager
         Inherits Common.DeviceExtensionInfoManager
 
+        ''' <summary>
+        ''' Types are queried in this fixed order, and a type's global base index is the sum of the
+        ''' counts of the types before it. Reordering changes the global indexes used by the legacy
+        ''' request.
+        ''' </summary>
+        Private Shared ReadOnly _ExtensionTypeOrder As Common.DeviceExtensionType() = {Common.DeviceExtensionType.RemoteIO, Common.DeviceExtensionType.ComSensor, Common.DeviceExtensionType.MultiSensor, Common.DeviceExtensionType.LightAndSunblind, Common.DeviceExtensionType.DisplayX50, Common.DeviceExtensionType.GenericExtension}
+
         Public Sub New(platform As ShortStackPlatform)
             MyBase.New(platform)
         End Sub
 
         ''' <summary>
-        ''' Types are queried in this fixed order, and deviceExtensionBaseIndex is passed ByRef and
-        ''' grows by each type's count. Reordering these calls changes the global indexes used by
-        ''' the legacy request.
+        ''' deviceExtensionBaseIndex is passed ByRef and grows by each type's count.
         ''' </summary>
         Public Overrides Function GetAllDeviceExtensionInfo() As System.Collections.Generic.List(Of Common.DeviceExtensionInfo)
             Dim result As New List(Of Common.DeviceExtensionInfo)
 
             Dim deviceExtensionBaseIndex As Integer
-            Dim instance As List(Of Common.DeviceExtensionInfo)
-
-            instance = InternalGetDeviceExtensionsInfo(Common.DeviceExtensionType.RemoteIO, deviceExtensionBaseIndex)
-            If instance IsNot Nothing Then result.AddRange(instance)
-
-            instance = InternalGetDeviceExtensionsInfo(Common.DeviceExtensionType.ComSensor, deviceExtensionBaseIndex)
-            If instance IsNot Nothing Then result.AddRange(instance)
-
-            instance = InternalGetDeviceExtensionsInfo(Common.DeviceExtensionType.MultiSensor, deviceExtensionBaseIndex)
-            If instance IsNot Nothing Then result.AddRange(instance)
-
-            instance = InternalGetDeviceExtensionsInfo(Common.DeviceExtensionType.LightAndSunblind, deviceExtensionBaseIndex)
-            If instance IsNot Nothing Then result.AddRange(instance)
-
-            instance = InternalGetDeviceExtensionsInfo(Common.DeviceExtensionType.DisplayX50, deviceExtensionBaseIndex)
-            If instance IsNot Nothing Then result.AddRange(instance)
-
-            instance = InternalGetDeviceExtensionsInfo(Common.DeviceExtensionType.GenericExtension, deviceExtensionBaseIndex)
-            If instance IsNot Nothing Then result.AddRange(instance)
+            For Each extensionType As Common.DeviceExtensionType In _ExtensionTypeOrder
+                Dim instance As List(Of Common.DeviceExtensionInfo) = InternalGetDeviceExtensionsInfo(extensionType, deviceExtensionBaseIndex)
+                If instance IsNot Nothing Then result.AddRange(instance)
+            Next
 
             Return result
         End Function
@@ -45,10 +35,9 @@ Namespace Platforms.ShortStack
         Public Overrides Function GetDeviceExtensionInfo(extensionType As Common.DeviceExtensionType) As List(Of Common.DeviceExtensionInfo)
             ' The base index is the sum of the counts of the types queried before this one in
             ' GetAllDeviceExtensionInfo, so a legacy request uses the same global index.
-            Dim orderedTypes() As Common.DeviceExtensionType = {Common.DeviceExtensionType.RemoteIO, Common.DeviceExtensionType.ComSensor, Common.DeviceExtensionType.MultiSensor, Common.DeviceExtensionType.LightAndSunblind, Common.DeviceExtensionType.DisplayX50, Common.DeviceExtensionType.GenericExtension}
             Dim deviceExtensionBaseIndex As Integer
-            For i As Integer = 0 To Array.IndexOf(orderedTypes, extensionType) - 1
-                deviceExtensionBaseIndex += GetNumberOfSupportedDeviceExtension(orderedTypes(i))
+            For i As Integer = 0 To Array.IndexOf(_ExtensionTypeOrder, extensionType) - 1
+                deviceExtensionBaseIndex += GetNumberOfSupportedDeviceExtension(_ExtensionTypeOrder(i))
             Next
             Return InternalGetDeviceExtensionsInfo(extensionType, deviceExtensionBaseIndex)
         End Function
