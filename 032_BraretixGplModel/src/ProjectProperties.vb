@@ -476,7 +476,7 @@ Public Class ProjectProperties
                "MeasurementSystem", projectInfo, _
                MeasurementSystem.Metric.ToString())))
 
-         ' A missing element falls back to the running application's version string.
+         ' A missing or unparsable element falls back to the running application's version.
          If Not System.Version.TryParse( _
             XmlTools.GetElementValue( _
                "ApplicationVersion", projectInfo, _

@@ -7,8 +7,7 @@ Namespace Debug.ShortStack
         Inherits WritableSection
 
         ''' <summary>
-        ''' Stored as a Single with a default of 1 when the attribute is absent; the accessor
-        ''' exposes it as Single.
+        ''' Stored as a Single with a default of 1 when the attribute is absent.
         ''' </summary>
         Private Shared _DebuggerTimeInterval As New ConfigurationProperty("debuggerTimeInterval", GetType(Single), 1.0F)
 

@@ -187,7 +187,8 @@ Namespace Shapes.Blocks
 #Region " Public methods "
 
         ''' <summary>
-        ''' The new timer builds its own ports. The shared shape properties and the start value are copied.
+        ''' The new timer builds its own ports. The shared shape properties and the start value are
+        ''' copied.
         ''' </summary>
         Public Overrides Function Clone() As Shape
 

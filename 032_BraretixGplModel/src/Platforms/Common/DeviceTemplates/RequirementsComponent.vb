@@ -34,8 +34,8 @@ Namespace Platforms.Common.DeviceTemplates
         Public Sub New(node As XmlNode, template As DeviceTemplate)
             MyBase.New(node, template)
 
-            ' An absent list attribute gives an empty list. Items are split on commas, empty ones
-            ' dropped, each trimmed, and duplicates kept.
+            ' An absent list attribute gives an empty list. Items are split on commas and trimmed,
+            ' blank ones are dropped, and duplicates kept.
             Dim rawList As String = template.TemplateManager.GetAttributeValue("list", node, [String].Empty)
             Dim requirements = rawList.Split(",".ToCharArray(), StringSplitOptions.RemoveEmptyEntries)
 
