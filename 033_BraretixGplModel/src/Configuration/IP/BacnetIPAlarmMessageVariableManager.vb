@@ -39,17 +39,9 @@ Public Class BacnetIPAlarmMessageVariableManager
         End If
     End Sub
     Private Shared Sub ReadDefinitionFromFile(filename As String)
-        Dim xml As String
-        Using s As Stream = File.OpenRead(filename)
-            Dim content() As Byte = New Byte(CInt(s.Length - 1)) {}
-            s.Read(content, 0, content.Length)
-            ' The content is decoded as UTF-8 unless a byte-order mark names another encoding; the mark itself is skipped.
-            Using r As New StreamReader(New MemoryStream(content), Text.Encoding.UTF8, True)
-                xml = r.ReadToEnd()
-            End Using
-        End Using
-
-        ReadDefinitionFromXmlString(xml)
+        ' The content is decoded as UTF-8 unless a byte-order mark names another encoding; the
+        ' mark itself is skipped.
+        ReadDefinitionFromXmlString(File.ReadAllText(filename))
     End Sub
     Private Shared Sub ReadDefinitionFromResource(resourceName As String)
         Dim xml As String
