@@ -78,8 +78,8 @@ Namespace Configuration.IP
 
         <OnDeserialized> _
         Private Sub OnDeserialized(ByVal context As StreamingContext)
-            ' Both "objType" and "objInstance" must be present. Together they rebuild the
-            ' identifier that OnSerializing split into two keys.
+            ' "objType", "objInstance" and "name" must be present. The first two together rebuild
+            ' the identifier that OnSerializing split into two keys.
             Dim objType As ObjectType = Me.m_ExtraJsonData("objType").ToObject(Of ObjectType)()
             Dim instanceId As Int32 = Me.m_ExtraJsonData("objInstance").ToObject(Of Int32)()
             Me.ObjectIdentifier.Value = New ObjectIdentifier(objType, instanceId)

@@ -296,7 +296,7 @@ Namespace Shapes.Blocks.IP
       If resource IsNot Nothing Then
         Dim MyBlockState = New BlockState(Me)
         ' Direction is tested as bit flags. A direction holding both Read and Write makes both
-        ' values True: Output and Input are then shown and the Priority input is shown.
+        ' values True: Output, Input and the Priority input are then all shown.
         Dim IsReadable As Boolean = (resource.Direction And BacnetIPNetworkValueDirection.Read) = BacnetIPNetworkValueDirection.Read
         Dim IsWritable As Boolean = (resource.Direction And BacnetIPNetworkValueDirection.Write) = BacnetIPNetworkValueDirection.Write
 

@@ -32,8 +32,8 @@ Namespace Model.Platforms.IP2.MBus
         End Sub
 
         ''' <summary>
-        ''' Returns the embedded device template as text. It is decoded as ASCII, so any non-ASCII
-        ''' byte becomes "?".
+        ''' Returns the embedded device template as text. It is decoded as UTF-8, and a leading
+        ''' byte-order mark is dropped.
         ''' </summary>
         Public Overrides Function GetDeviceTemplateExtension() As String
 
