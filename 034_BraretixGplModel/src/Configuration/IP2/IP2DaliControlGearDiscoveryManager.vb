@@ -336,13 +336,7 @@ Namespace Configuration.IP2
     Public Sub StopDiscovery()
       Logger.Trace("StopDiscovery (start)")
 
-      SyncLock Me
-        If m_CancellationTokenSource IsNot Nothing Then
-          Logger.Trace("StopDiscovery (canceling token)")
-
-          m_CancellationTokenSource.Cancel()
-        End If
-      End SyncLock
+      CancelTask()
 
       Logger.Trace("StopDiscovery (done)")
     End Sub
