@@ -320,9 +320,9 @@ Namespace Configuration.IP2.ChangeDetection
             Else
                 ' The url's type name is matched against the known names ignoring case, and the
                 ' enum name is written instead.
-                Dim parsedPair As KeyValuePair(Of ObjectType, String)? = IP2BacnetNetworkValueResource.RemoteObjectTypesParameters.FirstOrDefault(Function(p) String.Equals(p.Value, CStr(remoteObjectType), StringComparison.InvariantCultureIgnoreCase))
-                If parsedPair.HasValue AndAlso parsedPair.Value.Value IsNot Nothing Then
-                    remoteObjectType = parsedPair.Value.Key.ToString()
+                Dim parsedPair As KeyValuePair(Of ObjectType, String) = IP2BacnetNetworkValueResource.RemoteObjectTypesParameters.FirstOrDefault(Function(p) String.Equals(p.Value, CStr(remoteObjectType), StringComparison.InvariantCultureIgnoreCase))
+                If parsedPair.Value IsNot Nothing Then
+                    remoteObjectType = parsedPair.Key.ToString()
                 End If
             End If
 
