@@ -117,15 +117,7 @@ Namespace Configuration.IP.SmartSense
                                 ManualChange = True
                                 HandleEnumerationChange()
                             End If
-                            Dim enumProp As Global.Braretix.Shared.Properties.GenericProperty(Of SmartSenseEnumerationHolder) = Enumeration
-                            If enumProp Is Nothing Then
-                                Exit Select
-                            End If
-                            Dim enumHolder As SmartSenseEnumerationHolder = enumProp.Value
-                            If enumHolder Is Nothing Then
-                                Exit Select
-                            End If
-                            enumHolder.EnumerationName.AddAttribute(New Global.Braretix.Shared.Properties.BindablePropertyAttribute(False))
+                            Enumeration.Value.EnumerationName.AddAttribute(New Global.Braretix.Shared.Properties.BindablePropertyAttribute(False))
                     End Select
                 Finally
                     ManualChange = False
