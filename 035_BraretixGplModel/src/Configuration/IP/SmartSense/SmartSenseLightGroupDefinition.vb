@@ -176,7 +176,6 @@ Namespace Configuration.IP.SmartSense
                 Next
 
                 RegisterLightGroupCollectionHandlers(LightGroups.Value)
-                RegisterLightGroupsValueHoldersEventHandlers(LightGroups.Value)
 
                 ' Value holders are assigned after the handlers are registered, so values created
                 ' here also reach OnLightValueValueHolderValueCreated.
