@@ -43,16 +43,8 @@ Namespace Configuration.IP.SmartSense
     End Function
 
     Private Shared Function GetXmlFromFile(ByVal filename As String) As String
-      Dim xmlData As Byte()
-      Using stream As Stream = File.OpenRead(filename)
-        ReDim xmlData(0 To CInt(stream.Length - 1))
-        stream.Read(xmlData, 0, xmlData.Length)
-      End Using
-
       ' Bytes are decoded as UTF-8, or by the byte-order mark when one is present.
-      Using reader As New StreamReader(New MemoryStream(xmlData), System.Text.Encoding.UTF8, True)
-        Return reader.ReadToEnd()
-      End Using
+      Return File.ReadAllText(filename)
     End Function
 
     Private Shared Function GetXmlFromResource(ByVal resourceName As String) As String
