@@ -8,7 +8,8 @@ Namespace Configuration.IP.SmartSense
   ''' <summary>
   ''' Scales an image to fit TargetImageSize minus the padding. When padding is used, it centres the
   ''' result on a padding-coloured canvas of the full target size. When MaximumEncodedImageSize is
-  ''' positive, it lowers the colour count until the PNG encoding fits that many bytes or one colour is left.
+  ''' positive, it lowers the colour count until the PNG encoding fits that many bytes or one colour
+  ''' is left.
   ''' </summary>
   Public Class SmartSenseImageEncoder
     Implements IDisposable
@@ -132,8 +133,8 @@ Namespace Configuration.IP.SmartSense
 
     ''' <summary>
     ''' The colour counts tried are 254, 127, 64, 32, 16, 8, 4, 2, 1, and the 1-colour image is kept
-    ''' even when it is still over the byte limit. The halved value is rounded
-    ''' to even rather than truncated, so 63.5 becomes 64.
+    ''' even when it is still over the byte limit. The halved value is rounded to even rather than
+    ''' truncated, so 63.5 becomes 64.
     ''' </summary>
     Private Sub GeneratePreferredTargetImage(ByVal addExtraPadding As Boolean)
       If Me.MaximumEncodedImageSize <= 0 Then
