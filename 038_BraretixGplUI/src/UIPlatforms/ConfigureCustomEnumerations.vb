@@ -316,17 +316,16 @@ Public Class ConfigureCustomEnumerations
                 Else
                     esTreeView.SelectedEnumeration.Name = Me.m_PreviousEnumerationName
                 End If
-                ' Reset so that a later edit not started by Rename is treated as a new
-                ' enumeration.
-                m_PreviousEnumerationName = String.Empty
                 ' Update names collection
             Else
                 If esTreeView.SelectedEnumeration IsNot Nothing Then
                     esTreeView.SelectedEnumeration.Name = e.TreeNode.Text
                     Me.m_SelectedEnumeration = e.TreeNode.Tag
                 End If
-                m_PreviousEnumerationName = String.Empty
             End If
+            ' Reset so that a later edit not started by Rename is treated as a new
+            ' enumeration.
+            m_PreviousEnumerationName = String.Empty
 
         Else
             ' Label edits on any node other than the selected enumeration are discarded.
