@@ -646,12 +646,11 @@ Namespace UIPlatforms.NeuronChip
 				If TypeOf value Is KeyValuePair(Of Integer, String) Then
 					resource.ConstantValue.Value = DirectCast(value, KeyValuePair(Of Integer, String)).Key
 					networkVar.Value = DirectCast(value, KeyValuePair(Of Integer, String)).Key
-					resource.Save()
 				Else
 					resource.ConstantValue.Value = value
 					networkVar.Value = value
-					resource.Save()
 				End If
+				resource.Save()
 
                 ' When online, the whole owning entity is written. When offline, only the changed
                 ' field is saved.
