@@ -58,12 +58,7 @@ Public Class VavFormatTypeConverter
         Else
             sensor = CType(context.Instance, Braretix.Gpl.Model.Shapes.Blocks.FlowSensor)
         End If
-        ' The resource type given to the constructor picks the flow or the pressure index.
-        If Me.m_resourcetype Is GetType(NeuronChipVavFlowSensorResource) Then
-            NetworkVariableChangeableType = sensor.FlowIndexProperty.Resource
-        ElseIf Me.m_resourcetype Is GetType(NeuronChipVavPressureModuleResource) Then
-            NetworkVariableChangeableType = sensor.PressureIndexProperty.Resource
-        End If
+        NetworkVariableChangeableType = GetElementNvResource(sensor)
         Dim nvTypes As New List(Of String)
         For Each kvp As KeyValuePair(Of String, RootFormatConversionInfo) In NetworkVariableChangeableType.NvType.FormatConverter.Formats
 
@@ -104,12 +99,13 @@ Public Class VavFormatTypeConverter
     End Function
 
     Private Function GetElementNvResource(ByVal value As Object) As INetworkVariableChangeableType
+        ' The resource type given to the constructor picks the flow or the pressure index.
         If Me.m_resourcetype Is GetType(NeuronChipVavFlowSensorResource) Then
             Return CType(CType(value, Braretix.Gpl.Model.Shapes.Blocks.FlowSensor).FlowIndexProperty.Resource, INetworkVariableChangeableType)
         ElseIf Me.m_resourcetype Is GetType(NeuronChipVavPressureModuleResource) Then
             Return CType(CType(value, Braretix.Gpl.Model.Shapes.Blocks.FlowSensor).PressureIndexProperty.Resource, INetworkVariableChangeableType)
         End If
-        Return CType(CType(value, ILimitedResource).IndexProperty.Resource, INetworkVariableChangeableType)
+        Return Nothing
     End Function
 
 End Class
