@@ -298,7 +298,7 @@ Namespace Utils
                                    ByVal image As Object) As ButtonTool
             Dim button As ButtonTool = AddButtonTool(menu, key, displayName, shortcut, firstInGroup)
 
-            Call Me.SetImageOnTool(If(button, Me.ToolbarManager.Tools.Item(GetKeyValue(key))), image)
+            Call Me.SetImageOnTool(Me.ToolbarManager.Tools.Item(GetKeyValue(key)), image)
             Return button
 
         End Function
@@ -372,7 +372,7 @@ Namespace Utils
                                    ByVal image As Object) As ButtonTool
 
             Dim button As StateButtonTool = AddStateButtonTool(menu, key, displayName, shortcut, firstInGroup)
-            Me.SetImageOnTool(If(button, Me.ToolbarManager.Tools.Item(GetKeyValue(key))), image)
+            Me.SetImageOnTool(Me.ToolbarManager.Tools.Item(GetKeyValue(key)), image)
             Return button
 
         End Function
@@ -393,8 +393,7 @@ Namespace Utils
             If addToToolBar Then
                 tool = DirectCast(Me.Toolbar.Tools.AddTool(GetKeyValue(key)), StateButtonTool)
             End If
-            Dim sharedTool As ToolBase = If(tool, Me.ToolbarManager.Tools.Item(GetKeyValue(key)))
-            sharedTool.SharedProps.ToolTipText = displayName
+            Me.ToolbarManager.Tools.Item(GetKeyValue(key)).SharedProps.ToolTipText = displayName
 
             Return tool
 
