@@ -73,7 +73,6 @@ Namespace UIPlatforms.ResourceViewers.NeuronChip
             ' errors unchanged.
             If refreshAll Then
                 ' Get the properties of every DataObjects only one time
-                Dim checkedOwners As New List(Of Network.Data.Lon.ILonDataObject)
                 Dim ownerErrors As New Dictionary(Of Network.Data.Lon.ILonDataObject, Exception)
                 Dim readException As Exception = Nothing
 
@@ -83,7 +82,7 @@ Namespace UIPlatforms.ResourceViewers.NeuronChip
                     ' Each data object is refreshed at most once per pass, even when several
                     ' wrappers share it. An offline device is never read, and its stored values
                     ' stay as they are.
-                    If wrapper.IsValid AndAlso Not checkedOwners.Contains(wrapper.ValueField.OwnerEntity) AndAlso Me.Application.DevicePlatform.DeviceIsOnline Then
+                    If wrapper.IsValid AndAlso Not ownerErrors.ContainsKey(wrapper.ValueField.OwnerEntity) AndAlso Me.Application.DevicePlatform.DeviceIsOnline Then
                         Try
                             wrapper.ValueField.OwnerEntity.Refresh()
                             ' Clears an error left by an earlier wrapper once this owner reads
@@ -91,11 +90,10 @@ Namespace UIPlatforms.ResourceViewers.NeuronChip
                             readException = Nothing
                         Catch ex As Exception
                             readException = ex
-                            ownerErrors(wrapper.ValueField.OwnerEntity) = ex
                         End Try
-                        checkedOwners.Add(wrapper.ValueField.OwnerEntity)
-                    ElseIf wrapper.IsValid AndAlso checkedOwners.Contains(wrapper.ValueField.OwnerEntity) Then
-                        ownerErrors.TryGetValue(wrapper.ValueField.OwnerEntity, readException)
+                        ownerErrors(wrapper.ValueField.OwnerEntity) = readException
+                    ElseIf wrapper.IsValid AndAlso ownerErrors.ContainsKey(wrapper.ValueField.OwnerEntity) Then
+                        readException = ownerErrors(wrapper.ValueField.OwnerEntity)
                     ElseIf Not wrapper.IsValid Then
                         ' Index is zero-based and the message shows it one-based, e.g. index 4
                         ' reads "number: 5".

@@ -55,7 +55,6 @@ Namespace UIPlatforms.ResourceViewers.NeuronChip
 
         Protected Overrides Sub OnBeforeRefresh(ByVal resourceWrappers As List(Of ResourceWrapper), ByVal refreshAll As Boolean)
             If refreshAll Then
-                Dim processedFields As New List(Of Braretix.Network.Data.Lon.IConfigurationPropertyElement)
                 Dim readErrors As New Dictionary(Of Braretix.Network.Data.Lon.IConfigurationPropertyElement, Exception)
 
                 Dim lastException As Exception = Nothing
@@ -69,7 +68,7 @@ Namespace UIPlatforms.ResourceViewers.NeuronChip
                         ' Several rows can share one configuration property element, so each
                         ' element is read from the device only once per pass; rows after the first
                         ' reuse the values that read loaded.
-                        If Not processedFields.Contains(CType(rw.ValueField.OwnerEntity, Braretix.Network.Data.Lon.IConfigurationPropertyElement)) Then
+                        If Not readErrors.ContainsKey(CType(rw.ValueField.OwnerEntity, Braretix.Network.Data.Lon.IConfigurationPropertyElement)) Then
                             Try
                                 CType(rw.ValueField.OwnerEntity, Braretix.Network.Data.Lon.IConfigurationPropertyElement).Refresh(True)
                                 ' Cleared after a successful read so that a failed read on one
@@ -78,7 +77,6 @@ Namespace UIPlatforms.ResourceViewers.NeuronChip
                             Catch e As Exception
                                 lastException = e
                             End Try
-                            processedFields.Add(CType(rw.ValueField.OwnerEntity, Braretix.Network.Data.Lon.IConfigurationPropertyElement))
                             readErrors(CType(rw.ValueField.OwnerEntity, Braretix.Network.Data.Lon.IConfigurationPropertyElement)) = lastException
                         Else
                             lastException = readErrors(CType(rw.ValueField.OwnerEntity, Braretix.Network.Data.Lon.IConfigurationPropertyElement))
