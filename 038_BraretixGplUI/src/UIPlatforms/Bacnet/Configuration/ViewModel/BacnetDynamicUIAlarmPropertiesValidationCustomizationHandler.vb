@@ -143,7 +143,6 @@ Namespace UIPlatforms.Bacnet.Configuration.ViewModel
 
 			' When the alarm is disabled, only this handler's own errors are cleared.
 			If alarm.Enabled.Value Then
-
 				' Nothing is checked unless both limit editors are currently found in the control.
 				If highLimitPropertyEditor IsNot Nothing AndAlso lowLimitPropertyEditor IsNot Nothing Then
 					Dim highLimitError As String = highLimitPropertyEditor.EffectiveError
