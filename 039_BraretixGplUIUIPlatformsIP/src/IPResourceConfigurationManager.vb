@@ -205,9 +205,11 @@ Public Class IPResourceConfigurationManager
 			Dim VAV As DisplayableObjectGroup = New DisplayableObjectGroup(Me, "VAV")
 			' Each of the three VAV nodes reuses the project's existing resource, and one is
 			' created only when none exists yet.
-			Dim actuatorPosition As IPDisplayableResource = New IPDisplayableResource(VAV, If(CType(Application.ProjectManager.Project.ResourceManager.GetResources(Of BacnetIPVavActuatorPositionResource)(True).FirstOrDefault(), ResourceUsageInfo), Application.ProjectManager.Project.ResourceManager.CreateNextResource(GetType(BacnetIPVavActuatorPositionResource), Nothing)))
-			Dim actuatorCommand As IPDisplayableResource = New IPDisplayableResource(VAV, If(CType(Application.ProjectManager.Project.ResourceManager.GetResources(Of BacnetIPVavActuatorCommandResource)(True).FirstOrDefault(), ResourceUsageInfo), Application.ProjectManager.Project.ResourceManager.CreateNextResource(GetType(BacnetIPVavActuatorCommandResource), Nothing)))
-			Dim pressureDiffResource As IPDisplayableResource = New IPDisplayableResource(VAV, If(CType(Application.ProjectManager.Project.ResourceManager.GetResources(Of BacnetIPVavDiffPressureResource)(True).FirstOrDefault(), ResourceUsageInfo), Application.ProjectManager.Project.ResourceManager.CreateNextResource(GetType(BacnetIPVavDiffPressureResource), Nothing)))
+			Dim resources As ResourceManager = Application.ProjectManager.Project.ResourceManager
+			Dim existingOrNew As Func(Of Type, ResourceUsageInfo) = Function(resourceType) If(resources.GetResources(resourceType, True).FirstOrDefault(), resources.CreateNextResource(resourceType, Nothing))
+			Dim actuatorPosition As IPDisplayableResource = New IPDisplayableResource(VAV, existingOrNew(GetType(BacnetIPVavActuatorPositionResource)))
+			Dim actuatorCommand As IPDisplayableResource = New IPDisplayableResource(VAV, existingOrNew(GetType(BacnetIPVavActuatorCommandResource)))
+			Dim pressureDiffResource As IPDisplayableResource = New IPDisplayableResource(VAV, existingOrNew(GetType(BacnetIPVavDiffPressureResource)))
 
 			VAV.DisplayableObjects.AddRange({actuatorPosition, actuatorCommand, pressureDiffResource})
 			tree.Add(VAV)
