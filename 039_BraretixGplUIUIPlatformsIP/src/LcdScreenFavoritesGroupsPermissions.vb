@@ -158,10 +158,8 @@ Public Class LcdScreenFavoritesGroupsPermissions
     End Sub
 
     Private Sub LcdScreenFavoritesGroupPermissions_Disposed(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Disposed
-        If m_LcdResource IsNot Nothing Then
-            RemoveHandler m_LcdResource.Users.Value.Inserted, AddressOf OnUserInserted
-            RemoveHandler m_LcdResource.Users.Value.Removed, AddressOf OnUserRemoved
-        End If
+        ' Setting no resource unhooks the user list of the current one.
+        Me.Resource = Nothing
     End Sub
 
     Private Sub UpdateEnabled()
