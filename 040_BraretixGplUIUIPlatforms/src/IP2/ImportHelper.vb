@@ -187,15 +187,15 @@ Namespace IP2
 
         Private Function GetObjectsToSelectFrom(ByVal handler As ImportHandler) As List(Of Object)
             ' A failed listing is shown to the user and yields Nothing instead of an exception.
-            Dim objects = New List(Of IObjectImportInfo)
+            Dim objects As List(Of IObjectImportInfo)
 
             Try
                 objects = handler.ListObjects()
             Catch ex As Exception
                 'do not propagate listing exceptions; the failure is shown to the user instead
+                'any real exception during import will still be handled by the worker and properly propagated to the caller
                 MessageBox.Show(String.Format("The objects to import could not be listed: {0}", ex.Message), ApplicationInformation.ApplicationName, MessageBoxButtons.OK, MessageBoxIcon.Error)
                 Return Nothing
-                'any real exception during import will still be handled by the worker and properly propagated to the caller
             End Try
             Return objects.Cast(Of Object)().ToList()
         End Function
