@@ -232,8 +232,9 @@ Namespace UIPlatforms
       End If
 
       ' A container that has not been loaded yet gets its existing contents first, so expanding it
-      ' later still shows them.
-      If Not node.HasNodes Then
+      ' later still shows them. Only a new enumeration, which is selected, does so: the load itself
+      ' adds the contents with autoSelect False.
+      If autoSelect AndAlso Not node.HasNodes Then
         ExpandBranchOfTreeView(node)
         For Each childNode As UltraTreeNode In node.Nodes
           If childNode.Tag Is enumeration Then
