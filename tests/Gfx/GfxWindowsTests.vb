@@ -45,4 +45,24 @@ Public Class GfxWindowsTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub TheEnumerationsDialogOpenedOnAProjectEnumerationSelectsIt()
+        Using main As New Forms.Main()
+            main.Show()
+            Application.DoEvents()
+            Dim app = CType(GetType(Forms.Main).GetField("m_MainUI", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(main), GplApplication)
+            app.CreateNewProject(False)
+            Dim speed As New CustomEnumerations.Enumeration("Speed")
+            app.ProjectManager.Project.CustomEnumerations.Enumerations.Add(speed) ' a manager that holds enumerations and no group
+            Using dialog As New UIPlatforms.ConfigureCustomEnumerations() With {.Application = app, .SelectedEnumeration = speed}
+                dialog.AllowedEnumerationManagers.Add(app.ProjectManager.Project.CustomEnumerations) ' as the BACnet state texts' editor gives its own
+                dialog.Show()
+                Application.DoEvents()
+
+                Dim tree = CType(dialog.Controls.Find("esTreeView", True).Single(), UIPlatforms.EnumerationSelector)
+                Assert.Same(speed, tree.SelectedEnumeration)
+                Assert.Single(tree.SelectedNode.Parent.Nodes.Cast(Of Infragistics.Win.UltraWinTree.UltraTreeNode)(), Function(n) n.Tag Is speed)
+            End Using
+        End Using
+    End Sub
 End Class
