@@ -288,14 +288,14 @@ Namespace Configuration.ShortStack.ViewModel
 
 		Protected Overrides Sub InitializeViewProperties()
 			MyBase.InitializeViewProperties()
-			Dim a As ShortStackBooleanValueCommonResource = Me.ModelResource
+			Dim resource As ShortStackBooleanValueCommonResource = Me.ModelResource
 
-			Me.AddViewModelPropertyWithReference(a.CovMinSendTime, New PropertyWithUnits(Of Single)(Me, "CovMinSendTime", EngineeringUnits.Seconds))
-			Me.AddViewModelPropertyWithReference(a.CovPeriod, New PropertyWithUnits(Of Single)(Me, "CovPeriod", EngineeringUnits.Seconds))
+			Me.AddViewModelPropertyWithReference(resource.CovMinSendTime, New PropertyWithUnits(Of Single)(Me, "CovMinSendTime", EngineeringUnits.Seconds))
+			Me.AddViewModelPropertyWithReference(resource.CovPeriod, New PropertyWithUnits(Of Single)(Me, "CovPeriod", EngineeringUnits.Seconds))
 
 			' NetworkName has no model property behind it. Its value is taken once from
 			' GetCommonVariableName when the view properties are built.
-			Me.AddViewModelPropertyWithReference(Nothing, New GenericProperty(Of String)(Me, "NetworkName", a.GetCommonVariableName()))
+			Me.AddViewModelPropertyWithReference(Nothing, New GenericProperty(Of String)(Me, "NetworkName", resource.GetCommonVariableName()))
 
 			' Freezing keeps both send times in seconds, the unit they were created with.
 			Me.CovMinSendTime.FreezeUnits = True
@@ -372,12 +372,12 @@ Namespace Configuration.ShortStack.ViewModel
 
 		Protected Overrides Sub InitializeViewProperties()
 			MyBase.InitializeViewProperties()
-			Dim a As ShortStackNumericValueCommonResource = CType(Me.ModelResource, ShortStackNumericValueCommonResource)
+			Dim resource As ShortStackNumericValueCommonResource = CType(Me.ModelResource, ShortStackNumericValueCommonResource)
 
-			Me.AddViewModelPropertyWithReference(a.CovMinSendTime, New PropertyWithUnits(Of Single)(Me, "CovMinSendTime", EngineeringUnits.Seconds))
-			Me.AddViewModelPropertyWithReference(a.CovPeriod, New PropertyWithUnits(Of Single)(Me, "CovPeriod", EngineeringUnits.Seconds))
+			Me.AddViewModelPropertyWithReference(resource.CovMinSendTime, New PropertyWithUnits(Of Single)(Me, "CovMinSendTime", EngineeringUnits.Seconds))
+			Me.AddViewModelPropertyWithReference(resource.CovPeriod, New PropertyWithUnits(Of Single)(Me, "CovPeriod", EngineeringUnits.Seconds))
 
-			Me.AddViewModelPropertyWithReference(Nothing, New GenericProperty(Of String)(Me, "NetworkName", a.GetCommonVariableName()))
+			Me.AddViewModelPropertyWithReference(Nothing, New GenericProperty(Of String)(Me, "NetworkName", resource.GetCommonVariableName()))
 
 			Me.CovMinSendTime.FreezeUnits = True
 			Me.CovPeriod.FreezeUnits = True
@@ -452,11 +452,11 @@ Namespace Configuration.ShortStack.ViewModel
 
 		Protected Overrides Sub InitializeViewProperties()
 			MyBase.InitializeViewProperties()
-			Dim a As ShortStackHardwareOutputCommonResource = CType(Me.ModelResource, ShortStackHardwareOutputCommonResource)
+			Dim resource As ShortStackHardwareOutputCommonResource = CType(Me.ModelResource, ShortStackHardwareOutputCommonResource)
 
-			Me.AddViewModelPropertyWithReference(a.CovMinSendTime, New PropertyWithUnits(Of Single)(Me, "CovMinSendTime", EngineeringUnits.Seconds))
-			Me.AddViewModelPropertyWithReference(a.CovPeriod, New PropertyWithUnits(Of Single)(Me, "CovPeriod", EngineeringUnits.Seconds))
-			Me.AddViewModelPropertyWithReference(Nothing, New GenericProperty(Of String)(Me, "NetworkName", a.GetCommonVariableName()))
+			Me.AddViewModelPropertyWithReference(resource.CovMinSendTime, New PropertyWithUnits(Of Single)(Me, "CovMinSendTime", EngineeringUnits.Seconds))
+			Me.AddViewModelPropertyWithReference(resource.CovPeriod, New PropertyWithUnits(Of Single)(Me, "CovPeriod", EngineeringUnits.Seconds))
+			Me.AddViewModelPropertyWithReference(Nothing, New GenericProperty(Of String)(Me, "NetworkName", resource.GetCommonVariableName()))
 
 			Me.CovMinSendTime.FreezeUnits = True
 			Me.CovPeriod.FreezeUnits = True
@@ -531,11 +531,11 @@ Namespace Configuration.ShortStack.ViewModel
 
 		Protected Overrides Sub InitializeViewProperties()
 			MyBase.InitializeViewProperties()
-			Dim a As ShortStackHardwareInputCommonResource = CType(Me.ModelResource, ShortStackHardwareInputCommonResource)
+			Dim resource As ShortStackHardwareInputCommonResource = CType(Me.ModelResource, ShortStackHardwareInputCommonResource)
 
-			Me.AddViewModelPropertyWithReference(a.CovMinSendTime, New PropertyWithUnits(Of Single)(Me, "CovMinSendTime", EngineeringUnits.Seconds))
-			Me.AddViewModelPropertyWithReference(a.CovPeriod, New PropertyWithUnits(Of Single)(Me, "CovPeriod", EngineeringUnits.Seconds))
-			Me.AddViewModelPropertyWithReference(Nothing, New GenericProperty(Of String)(Me, "NetworkName", a.GetCommonVariableName()))
+			Me.AddViewModelPropertyWithReference(resource.CovMinSendTime, New PropertyWithUnits(Of Single)(Me, "CovMinSendTime", EngineeringUnits.Seconds))
+			Me.AddViewModelPropertyWithReference(resource.CovPeriod, New PropertyWithUnits(Of Single)(Me, "CovPeriod", EngineeringUnits.Seconds))
+			Me.AddViewModelPropertyWithReference(Nothing, New GenericProperty(Of String)(Me, "NetworkName", resource.GetCommonVariableName()))
 
 			Me.CovMinSendTime.FreezeUnits = True
 			Me.CovPeriod.FreezeUnits = True
@@ -620,12 +620,12 @@ Namespace Configuration.ShortStack.ViewModel
 
 		Protected Overrides Sub InitializeViewProperties()
 			MyBase.InitializeViewProperties()
-			Dim a As ShortStackBooleanConstantResource = Me.ModelResource
+			Dim resource As ShortStackBooleanConstantResource = Me.ModelResource
 
 			' The enum provider and the two mapping handlers are named by string. Renaming
 			' OnQueryDefaultValueMembers, OnModelValueChanged or OnViewValueChanged means changing
 			' these strings too.
-			Me.AddViewModelPropertyWithReference(a.InitialValue, New GenericProperty(Of Boolean)(Me, "InitialValue"), _
+			Me.AddViewModelPropertyWithReference(resource.InitialValue, New GenericProperty(Of Boolean)(Me, "InitialValue"), _
 												 New Attribute() {New CustomEnumProviderAttribute("OnQueryDefaultValueMembers", False, True)}, _
 												 "OnModelValueChanged", "OnViewValueChanged")
 		End Sub
@@ -671,11 +671,11 @@ Namespace Configuration.ShortStack.ViewModel
 
 		Protected Overrides Sub InitializeViewProperties()
 			MyBase.InitializeViewProperties()
-			Dim a As ShortStackEnumConstantResource = Me.ModelResource
+			Dim resource As ShortStackEnumConstantResource = Me.ModelResource
 
 			' The provider is named by string, as in the boolean constant, so renaming
 			' OnQueryDefaultValueMembers breaks the link.
-			Me.AddViewModelPropertyWithReference(a.InitialValue, New GenericProperty(Of Integer)(Me, "InitialValue"), _
+			Me.AddViewModelPropertyWithReference(resource.InitialValue, New GenericProperty(Of Integer)(Me, "InitialValue"), _
 												 New Attribute() {New CustomEnumProviderAttribute("OnQueryDefaultValueMembers", False, False)})
 		End Sub
 
@@ -699,10 +699,10 @@ Namespace Configuration.ShortStack.ViewModel
 
 		Protected Overrides Sub InitializeViewProperties()
 			MyBase.InitializeViewProperties()
-			Dim a As ShortStackNumericConstantResource = Me.ModelResource
+			Dim resource As ShortStackNumericConstantResource = Me.ModelResource
 
 			' Plain Double with no enum provider, unlike the boolean and enum constants.
-			Me.AddViewModelPropertyWithReference(a.InitialValue, New GenericProperty(Of Double)(Me, "InitialValue"))
+			Me.AddViewModelPropertyWithReference(resource.InitialValue, New GenericProperty(Of Double)(Me, "InitialValue"))
 		End Sub
 
 #End Region
@@ -775,22 +775,22 @@ Namespace Configuration.ShortStack.ViewModel
 
 		Protected Overrides Sub InitializeViewProperties()
 			MyBase.InitializeViewProperties()
-			Dim a As ShortStackSetpointConstantResource = Me.ModelResource
+			Dim resource As ShortStackSetpointConstantResource = Me.ModelResource
 
 			' Sepoint constant cannot take resource format.
-			Dim f As Braretix.Network.Data.Lon.TypeFormatInfo = a.Setpoint.Format
+			Dim f As Braretix.Network.Data.Lon.TypeFormatInfo = resource.Setpoint.Format
 
 
 			' All six setpoints share OccupiedCool's limits and units. The range and unit are
 			' fixed into the view properties here, so a change to them needs a full reinitialize.
-			Dim r As New RangeAttribute(a.OccupiedCool.CustomLimits.MinimumBase, a.OccupiedCool.CustomLimits.MaximumBase)
-			Dim u As EngineeringUnits = CType(a.OccupiedCool, IPropertyWithUnits).Units.Id
-			Me.AddViewModelPropertyWithReference(a.OccupiedCool, New PropertyWithUnits(Of Double)(Me, "OccupiedCool", u), New Attribute() {r})
-			Me.AddViewModelPropertyWithReference(a.StandbyCool, New PropertyWithUnits(Of Double)(Me, "StandbyCool", u), New Attribute() {r})
-			Me.AddViewModelPropertyWithReference(a.UnoccupiedCool, New PropertyWithUnits(Of Double)(Me, "UnoccupiedCool", u), New Attribute() {r})
-			Me.AddViewModelPropertyWithReference(a.OccupiedHeat, New PropertyWithUnits(Of Double)(Me, "OccupiedHeat", u), New Attribute() {r})
-			Me.AddViewModelPropertyWithReference(a.StandbyHeat, New PropertyWithUnits(Of Double)(Me, "StandbyHeat", u), New Attribute() {r})
-			Me.AddViewModelPropertyWithReference(a.UnoccupiedHeat, New PropertyWithUnits(Of Double)(Me, "UnoccupiedHeat", u), New Attribute() {r})
+			Dim r As New RangeAttribute(resource.OccupiedCool.CustomLimits.MinimumBase, resource.OccupiedCool.CustomLimits.MaximumBase)
+			Dim u As EngineeringUnits = CType(resource.OccupiedCool, IPropertyWithUnits).Units.Id
+			Me.AddViewModelPropertyWithReference(resource.OccupiedCool, New PropertyWithUnits(Of Double)(Me, "OccupiedCool", u), New Attribute() {r})
+			Me.AddViewModelPropertyWithReference(resource.StandbyCool, New PropertyWithUnits(Of Double)(Me, "StandbyCool", u), New Attribute() {r})
+			Me.AddViewModelPropertyWithReference(resource.UnoccupiedCool, New PropertyWithUnits(Of Double)(Me, "UnoccupiedCool", u), New Attribute() {r})
+			Me.AddViewModelPropertyWithReference(resource.OccupiedHeat, New PropertyWithUnits(Of Double)(Me, "OccupiedHeat", u), New Attribute() {r})
+			Me.AddViewModelPropertyWithReference(resource.StandbyHeat, New PropertyWithUnits(Of Double)(Me, "StandbyHeat", u), New Attribute() {r})
+			Me.AddViewModelPropertyWithReference(resource.UnoccupiedHeat, New PropertyWithUnits(Of Double)(Me, "UnoccupiedHeat", u), New Attribute() {r})
 
 			' Units are frozen so the view cannot switch away from the model's unit. A model unit
 			' change is handled by reinitializing instead.
@@ -805,10 +805,10 @@ Namespace Configuration.ShortStack.ViewModel
 		Protected Overrides Sub OnModelResourceResourcePropertyChanged(ByVal sender As Object, ByVal e As ResourcePropertyChangedEventArgs)
 			MyBase.OnModelResourceResourcePropertyChanged(sender, e)
 			' Check if the units have been changed
-			Dim o As ShortStackSetpointConstantResource = CType(Me.ModelResource, ShortStackSetpointConstantResource)
+			Dim resource As ShortStackSetpointConstantResource = CType(Me.ModelResource, ShortStackSetpointConstantResource)
 			' Only OccupiedCool is compared, which is enough because all six view properties were
 			' created with OccupiedCool's units. A mismatch rebuilds them all with the new units.
-			If CType(o.OccupiedCool, IPropertyWithUnits).Units.Id <> Me.OccupiedCool.Units.Id Then
+			If CType(resource.OccupiedCool, IPropertyWithUnits).Units.Id <> Me.OccupiedCool.Units.Id Then
 				' Yes, then just update the view model property units
 				Me.ReinitializeViewProperties()
 			End If

@@ -198,11 +198,11 @@ Namespace Configuration.ShortStack.ViewModel
 
 		Protected Overrides Sub InitializeViewProperties()
 			MyBase.InitializeViewProperties()
-			Dim a As ShortStackNetworkVariableStatusResource = CType(Me.ModelResource, ShortStackNetworkVariableStatusResource)
+			Dim resource As ShortStackNetworkVariableStatusResource = CType(Me.ModelResource, ShortStackNetworkVariableStatusResource)
 
-			Me.AddViewModelPropertyWithReference(a.CovMinSendTime, New PropertyWithUnits(Of Single)(Me, "CovMinSendTime", EngineeringUnits.Seconds))
-			Me.AddViewModelPropertyWithReference(a.CovPeriod, New PropertyWithUnits(Of Single)(Me, "CovPeriod", EngineeringUnits.Seconds))
-			Me.AddViewModelPropertyWithReference(a.NetworkName, New GenericProperty(Of String)(Me, "NetworkName"))
+			Me.AddViewModelPropertyWithReference(resource.CovMinSendTime, New PropertyWithUnits(Of Single)(Me, "CovMinSendTime", EngineeringUnits.Seconds))
+			Me.AddViewModelPropertyWithReference(resource.CovPeriod, New PropertyWithUnits(Of Single)(Me, "CovPeriod", EngineeringUnits.Seconds))
+			Me.AddViewModelPropertyWithReference(resource.NetworkName, New GenericProperty(Of String)(Me, "NetworkName"))
 
 			Me.CovMinSendTime.FreezeUnits = True
 			Me.CovPeriod.FreezeUnits = True
