@@ -1343,9 +1343,8 @@ Namespace Shapes.Blocks
                     End If
                 Next
 
-                'Fix TD 3068 issue on NVs specialty accepted.
+                ' The copy takes this block's output port formats, port visibility and collapsed state.
                 Dim state As BlockState = New BlockState(Me)
-                'fix for TD 3690.
                 state.Restore(toBlock, BlockStateOptions.Formats Or BlockStateOptions.Visibility Or BlockStateOptions.Collapsibility)
             End If
         End Sub
