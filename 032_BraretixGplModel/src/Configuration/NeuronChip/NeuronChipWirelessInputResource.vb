@@ -177,14 +177,14 @@ Namespace Configuration.NeuronChip
             'Bit 0: commissioned, Bit 1: IsublimitActif, Bit2: IsInterSw, Bit 3: Is Expired,
             'Bit 4 OnDemandRequest, Bit5: HasUsedSetpoint, Bit 6: UseUSUnit
 
-            Dim toto As UserNodeInfo = New UserNodeInfo()
-            toto.SetSize(1)
-            Dim structuretotest = New StructureTreeNode(Nothing, toto, 1)
-            Dim infoForTestingLinkButton = New UserNodeInfo()
-            infoForTestingLinkButton.SetSize(1)
+            Dim holderInfo As UserNodeInfo = New UserNodeInfo()
+            holderInfo.SetSize(1)
+            Dim holderStructure = New StructureTreeNode(Nothing, holderInfo, 1)
+            Dim modeInfo = New UserNodeInfo()
+            modeInfo.SetSize(1)
             ' Mode is a one-byte bit field, with bit meanings as listed above. It sits under a
             ' one-byte holder structure.
-            m_Mode = New BitFieldTreeNode(structuretotest, infoForTestingLinkButton, 0, 1, 1, 0, 0, False, 7, 1)
+            m_Mode = New BitFieldTreeNode(holderStructure, modeInfo, 0, 1, 1, 0, 0, False, 7, 1)
 
             Dim info = New UserNodeInfo()
             info.SetSize(2)
