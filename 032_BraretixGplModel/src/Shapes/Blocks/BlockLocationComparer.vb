@@ -14,11 +14,11 @@ Namespace Shapes.Blocks
       Public Overrides Function Compare(ByVal x As Block, ByVal y As Block) As Integer
          If x.Document IsNot y.Document AndAlso TypeOf x.Document Is DrawingDocument AndAlso TypeOf y.Document Is DrawingDocument Then
             ' Each block is looked up in its own project's list.
-            Dim num As Integer = x.Project.Documents.IndexOf(CType(x.Document, IDocument))
-            Dim num2 As Integer = y.Project.Documents.IndexOf(CType(y.Document, IDocument))
-            If num = num2 Then
+            Dim xDocumentIndex As Integer = x.Project.Documents.IndexOf(CType(x.Document, IDocument))
+            Dim yDocumentIndex As Integer = y.Project.Documents.IndexOf(CType(y.Document, IDocument))
+            If xDocumentIndex = yDocumentIndex Then
                Return 0
-            ElseIf num < num2 Then
+            ElseIf xDocumentIndex < yDocumentIndex Then
                Return -1
             Else
                Return 1
