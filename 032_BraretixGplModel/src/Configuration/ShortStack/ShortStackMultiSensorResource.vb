@@ -222,8 +222,7 @@ Namespace Configuration.ShortStack
 #Region " Private Methods "
 
         Friend Function GetCommonResource() As INetworkVariableStatusResource
-            Dim returnValue As INetworkVariableStatusResource = New ShortStackNetworkVariableStatusHelper().GetNetworkVariableStatusResource(Me)
-            Return returnValue
+            Return New ShortStackNetworkVariableStatusHelper().GetNetworkVariableStatusResource(Me)
         End Function
 
 #End Region

@@ -177,8 +177,7 @@ Public Class ShortStackSmartButtonResource
     Dim singleResourceIndex = Me.Index Mod revisedIndex
     singleResourceIndex *= SmartButtonNetworkValueType.GetValues(GetType(SmartButtonNetworkValueType)).Length
     singleResourceIndex += NetworkValueType
-    Dim value = CType(CType(nv, Network.Data.Lon.ILonDataObject).RootFieldNode.Nodes(singleResourceIndex), ObjectProperty).Value
-    Return value
+    Return CType(CType(nv, Network.Data.Lon.ILonDataObject).RootFieldNode.Nodes(singleResourceIndex), ObjectProperty).Value
   End Function
 
   Public ReadOnly Property ValueType() As ModifiableValueType Implements INetworkVariableModifiableValue.ValueType
