@@ -68,8 +68,7 @@ Namespace Shapes.Blocks.ShortStack
         <Browsable(False)>
         Public ReadOnly Property ResourceType() As Type Implements ILimitedResource.ResourceType
             Get
-                Dim res = GetType(ShortStackSmartButtonResource)
-                Return res
+                Return GetType(ShortStackSmartButtonResource)
             End Get
         End Property
 

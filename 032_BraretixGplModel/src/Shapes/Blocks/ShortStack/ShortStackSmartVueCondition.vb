@@ -71,8 +71,7 @@ Namespace Shapes.Blocks.ShortStack
         <Browsable(False)>
         Public ReadOnly Property ResourceType() As Type Implements ILimitedResource.ResourceType
             Get
-                Dim res = GetType(ShortStackSmartVueModuleResource)
-                Return res
+                Return GetType(ShortStackSmartVueModuleResource)
             End Get
         End Property
 
