@@ -245,8 +245,7 @@ Namespace Shapes.Blocks.Bacnet
       ' Strings pass through unchanged; nothing here checks that the name is one of the listed
       ' registers.
       If TypeOf value Is String Then
-        Dim result As String = CType(value, String)
-        Return result
+        Return CType(value, String)
       Else
         Return MyBase.ConvertFrom(context, culture, value)
       End If
