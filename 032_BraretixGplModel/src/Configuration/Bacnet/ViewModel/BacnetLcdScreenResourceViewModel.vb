@@ -244,7 +244,7 @@ Namespace Configuration.Bacnet.ViewModel
 
 			' The object name is limited to 32 characters and is not linked back through any
 			' handler in this class.
-			Me.AddViewModelPropertyWithReference(Nothing, New GenericProperty(Of String)(CType(Me, IObjectPropertyContainer), "ObjectName", curLcdScreenResource.Name),
+			Me.AddViewModelPropertyWithReference(Nothing, New GenericProperty(Of String)(Me, "ObjectName", curLcdScreenResource.Name),
 																				New CategoryAttribute("General"),
 																				New DisplayNameAttribute("Object name"),
 																				New MaxLengthAttribute(32))
@@ -252,21 +252,21 @@ Namespace Configuration.Bacnet.ViewModel
 			' into it.
 			Dim configData As LcdScreenCustomizableConfigHolder = Me.m_LcdScreenCustomResource.ConfigHolder
 
-			Me.AddViewModelPropertyWithReference(Nothing, New GenericProperty(Of ObjectPropertyContainerCollection(Of CommonLcdScreenTextLineInfo))(CType(Me, IObjectPropertyContainer), "MainScreenLines", New ObjectPropertyContainerCollection(Of CommonLcdScreenTextLineInfo)))
-			Me.AddViewModelPropertyWithReference(Nothing, New EnumPropertyView(CType(Me, IObjectPropertyContainer), "AboutScreenStyle", configData.AboutPageDisplayStyle))
-			Me.AddViewModelPropertyWithReference(Nothing, New GenericProperty(Of ObjectPropertyContainerCollection(Of CommonLcdScreenTextLineInfo))(CType(Me, IObjectPropertyContainer), "AboutScreenLines", New ObjectPropertyContainerCollection(Of CommonLcdScreenTextLineInfo)))
-			Me.AddViewModelPropertyWithReference(Nothing, New BitmapProperty(CType(Me, IObjectPropertyContainer), "AboutImage", configData.AboutPageImage))
-			Me.AddViewModelPropertyWithReference(Nothing, New IntProperty(CType(Me, IObjectPropertyContainer), "AboutImagePadding", configData.AboutPageImagePadding))
+			Me.AddViewModelPropertyWithReference(Nothing, New GenericProperty(Of ObjectPropertyContainerCollection(Of CommonLcdScreenTextLineInfo))(Me, "MainScreenLines", New ObjectPropertyContainerCollection(Of CommonLcdScreenTextLineInfo)))
+			Me.AddViewModelPropertyWithReference(Nothing, New EnumPropertyView(Me, "AboutScreenStyle", configData.AboutPageDisplayStyle))
+			Me.AddViewModelPropertyWithReference(Nothing, New GenericProperty(Of ObjectPropertyContainerCollection(Of CommonLcdScreenTextLineInfo))(Me, "AboutScreenLines", New ObjectPropertyContainerCollection(Of CommonLcdScreenTextLineInfo)))
+			Me.AddViewModelPropertyWithReference(Nothing, New BitmapProperty(Me, "AboutImage", configData.AboutPageImage))
+			Me.AddViewModelPropertyWithReference(Nothing, New IntProperty(Me, "AboutImagePadding", configData.AboutPageImagePadding))
 
-			Me.AddViewModelPropertyWithReference(Nothing, New GenericProperty(Of ObjectPropertyContainerCollection(Of CommonLcdScreenUserInfo))(CType(Me, IObjectPropertyContainer), "Users", New ObjectPropertyContainerCollection(Of CommonLcdScreenUserInfo)))
-			Me.AddViewModelPropertyWithReference(Nothing, New GenericProperty(Of Boolean)(CType(Me, IObjectPropertyContainer), "English", configData.UseBuiltInEnglish))
-			Me.AddViewModelPropertyWithReference(Nothing, New GenericProperty(Of Boolean)(CType(Me, IObjectPropertyContainer), "French", configData.UseBuiltInFrench))
-			Me.AddViewModelPropertyWithReference(Nothing, New GenericProperty(Of Boolean)(CType(Me, IObjectPropertyContainer), "CustomLanguage", configData.UseOptionalLanguage))
-			Me.AddViewModelPropertyWithReference(Nothing, New GenericProperty(Of String)(CType(Me, IObjectPropertyContainer), "Languages", Me.GetLanguageDisplayName(configData.OptionalLanguageFileKey)))
+			Me.AddViewModelPropertyWithReference(Nothing, New GenericProperty(Of ObjectPropertyContainerCollection(Of CommonLcdScreenUserInfo))(Me, "Users", New ObjectPropertyContainerCollection(Of CommonLcdScreenUserInfo)))
+			Me.AddViewModelPropertyWithReference(Nothing, New GenericProperty(Of Boolean)(Me, "English", configData.UseBuiltInEnglish))
+			Me.AddViewModelPropertyWithReference(Nothing, New GenericProperty(Of Boolean)(Me, "French", configData.UseBuiltInFrench))
+			Me.AddViewModelPropertyWithReference(Nothing, New GenericProperty(Of Boolean)(Me, "CustomLanguage", configData.UseOptionalLanguage))
+			Me.AddViewModelPropertyWithReference(Nothing, New GenericProperty(Of String)(Me, "Languages", Me.GetLanguageDisplayName(configData.OptionalLanguageFileKey)))
 			' Starts as "English" and is overwritten by the language id below. An unknown id, or
 			' id 2 with no matching language, leaves "English".
-			Me.AddViewModelPropertyWithReference(Nothing, New GenericProperty(Of String)(CType(Me, IObjectPropertyContainer), "DefaultLanguage", "English"))
-			Me.AddViewModelPropertyWithReference(Nothing, New GenericProperty(Of ObjectPropertyContainerCollection(Of CommonLcdScreenFavoriteGroupInfo))(CType(Me, IObjectPropertyContainer), "FavoritesGroups", New ObjectPropertyContainerCollection(Of CommonLcdScreenFavoriteGroupInfo)))
+			Me.AddViewModelPropertyWithReference(Nothing, New GenericProperty(Of String)(Me, "DefaultLanguage", "English"))
+			Me.AddViewModelPropertyWithReference(Nothing, New GenericProperty(Of ObjectPropertyContainerCollection(Of CommonLcdScreenFavoriteGroupInfo))(Me, "FavoritesGroups", New ObjectPropertyContainerCollection(Of CommonLcdScreenFavoriteGroupInfo)))
 
 			Dim commonMainLineInfo As CommonLcdScreenTextLineInfo
 			Dim bacnetMainLineInfo As LcdScreenTextLineInfo
