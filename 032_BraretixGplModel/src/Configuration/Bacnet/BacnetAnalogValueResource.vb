@@ -315,7 +315,7 @@ Namespace Configuration.Bacnet
         Public Property Enumeration As Enumeration Implements IEnumerationResource.Enumeration
             Get
                 Dim enumm As Enumeration = Nothing
-                If EnumID IsNot Nothing AndAlso EnumID.Value <> 65535 Then
+                If EnumID IsNot Nothing AndAlso EnumID.Value <> InvalidEnumID Then
                     Dim enumKey As String = CStr(EnumID.Value)
                     Dim manager As StateTextResource = CType(Me.Project.ResourceManager.CreateInactiveResource(GetType(StateTextResource), 0), StateTextResource)
                     enumm = manager.GetEnumerationFromKey(enumKey)
@@ -377,7 +377,7 @@ Namespace Configuration.Bacnet
         Private m_ManualChange As Boolean
 
         ''' <summary>
-        ''' Same sentinel as the literal 65535 used for EnumID in this class.
+        ''' EnumID value that means no state-text enumeration is set.
         ''' </summary>
         Public Const InvalidEnumID As Integer = 65535
 
@@ -412,7 +412,7 @@ Namespace Configuration.Bacnet
             [Properties].Add(New StringProperty(Me, "AlarmValueNames"))
 
             NumberOfStates.Value = 0
-            EnumID.Value = 65535
+            EnumID.Value = InvalidEnumID
             DefaultValue.Value = 1
             ' Both label lists are display text derived from the limits. They are excluded from
             ' the binary stream and start as "No values".
@@ -444,8 +444,8 @@ Namespace Configuration.Bacnet
         Protected Overrides Sub InternalSave()
             MyBase.InternalSave()
 
-            ' At 65535 the existing format is left untouched rather than cleared.
-            If EnumID IsNot Nothing AndAlso EnumID.Value <> 65535 Then
+            ' At InvalidEnumID the existing format is left untouched rather than cleared.
+            If EnumID IsNot Nothing AndAlso EnumID.Value <> InvalidEnumID Then
                 ' The format is keyed by manager "ST" and the decimal text of EnumID, for example
                 ' EnumID 7 gives key "7".
                 ResourceFormat = New EnumFormat("ST", CStr(EnumID.Value))
