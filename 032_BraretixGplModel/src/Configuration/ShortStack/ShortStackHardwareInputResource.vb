@@ -1128,8 +1128,8 @@ Namespace Configuration.ShortStack
             ElseIf Me.SignalInterpretation.Value = InputSignalInterpretation.SetpointOffset Then
                 ' Seeds the default setpoint table of 0 to 10000 ohms mapping to -4 to +4.
                 ' AssignSetpointOffsetTable then places the dead band at 4500 and 5500.
-                Me.LookupTable.Value.SetXValues(0, {0, 0, 0, 10000})
-                Me.LookupTable.Value.SetYValues(0, {-4, 0, 0, 4})
+                Me.LookupTable.Value.SetXValues(0, {0, 0, 0, SetpointResistanceMaxInit})
+                Me.LookupTable.Value.SetYValues(0, {-SetpointTemperatureRangeInit, 0, 0, SetpointTemperatureRangeInit})
                 ClearLookupTableFromIndex(4)
                 AssignSetpointOffsetTable()
             ElseIf Me.SignalInterpretation.Value = InputSignalInterpretation.MultiLevel Then
