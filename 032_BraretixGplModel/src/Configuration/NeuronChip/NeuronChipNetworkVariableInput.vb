@@ -114,8 +114,8 @@ Namespace Configuration.NeuronChip
                 ' Each input owns a 3-byte slot (ConfigurationSize) in device file 9, so Index 4
                 ' reads bytes 12 to 14. The write in InternalConfigureDevice must use the same
                 ' offset.
-                transfer.StartPosition = 3 * Me.Index
-                transfer.ReadBufferLength = 3
+                transfer.StartPosition = ConfigurationSize * Me.Index
+                transfer.ReadBufferLength = ConfigurationSize
                 CType(platform.Device, Network.Data.Lon.LonDevice).ReadFtpFile(transfer)
                 Me.ReadConfigurationFromDevice(platform, transfer.Data)
             Catch ex As Exception
@@ -277,7 +277,7 @@ Namespace Configuration.NeuronChip
                     Try
                         transferFile.Data = Me.GetBinarySettings(platform)
                         transferFile.FileIndex = 9
-                        transferFile.StartPosition = 3 * Me.Index
+                        transferFile.StartPosition = ConfigurationSize * Me.Index
                         CType(platform.Device, Network.Data.Lon.LonDevice).WriteFtpFile(transferFile)
                         NLog.LogManager.GetLogger("PlatformTraceSource").Info(My.Resources.Model_Strings.NeuronChipNetworkVariableInput_ConfigureDevice_SendSucceeded)
                     Catch ex As Exception
