@@ -235,8 +235,8 @@ Namespace Configuration.NeuronChip
                 ' File index 16 with a read length of 6 covers the whole damper file.
                 ' ReadVAVUniqueParametersFromDevice and both write methods use the same index.
                 file.FileIndex = 16
-                file.StartPosition = 0
-                file.ReadBufferLength = 6
+                file.StartPosition = ConfigurationOffset
+                file.ReadBufferLength = ConfigurationSize
                 DirectCast(platform.Device, LonDevice).ReadFtpFile(file)
 
                 If readVAVUniqueParameters Then
@@ -318,8 +318,8 @@ Namespace Configuration.NeuronChip
             If (readFtpParameters) Then
                 Dim file As New FileTransfer()
                 file.FileIndex = 16
-                file.StartPosition = 0
-                file.ReadBufferLength = 6
+                file.StartPosition = ConfigurationOffset
+                file.ReadBufferLength = ConfigurationSize
                 DirectCast(platform.Device, LonDevice).ReadFtpFile(file)
 
                 Dim arrayIndex As Integer
@@ -395,7 +395,7 @@ Namespace Configuration.NeuronChip
                     If saveVAVUniqueParameters Then
                         file.Data = GetBinarySettings()
                         file.FileIndex = 16
-                        file.StartPosition = 0
+                        file.StartPosition = ConfigurationOffset
                         DirectCast(platform.Device, LonDevice).WriteFtpFile(file)
                     Else
                         file.Data = m_UseExternalDamper.RawValue
@@ -446,7 +446,7 @@ Namespace Configuration.NeuronChip
                     ' external damper byte that follows them in file 16 is not touched.
                     ftpFile.Data = totalList.ToArray()
                     ftpFile.FileIndex = 16
-                    ftpFile.StartPosition = 0
+                    ftpFile.StartPosition = ConfigurationOffset
                     DirectCast(platform.Device, LonDevice).WriteFtpFile(ftpFile)
 
                 End If
