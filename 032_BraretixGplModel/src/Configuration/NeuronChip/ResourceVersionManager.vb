@@ -31,7 +31,7 @@ Namespace Configuration.NeuronChip
         Case GetType(Configuration.NeuronChip.NeuronChipWirelessModuleResource)
           pos = 1572
       End Select
-      pos += 12 * (resource.Index)
+      pos += ResourceInfoSize * (resource.Index)
 
       Dim ft = New FileTransfer
       ft.FileIndex = &HD
