@@ -241,12 +241,12 @@ Namespace Shapes.Blocks
             CType(StartDelay_Low1, Block).Bounds = New Drawing.Rectangle(1000, 72, 96, 73)
             CType(InternalConstantNumeric2, Block).Bounds = New Drawing.Rectangle(900, 168, 48, 12)
             ' A value of 1 keeps StartDelay_Low1 permanently enabled.
-            CType(InternalConstantNumeric2, InternalConstantNumeric).SingleValue = 1
+            InternalConstantNumeric2.SingleValue = 1
             CType(StartDelay_Hi1, Block).Bounds = New Drawing.Rectangle(600, 492, 96, 73)
             CType(InternalConstantNumeric9, Block).Bounds = New Drawing.Rectangle(900, 624, 48, 12)
             CType(InternalConstantNumeric7, Block).Bounds = New Drawing.Rectangle(528, 564, 48, 12)
             ' A value of 1 keeps StartDelay_Hi1 permanently enabled.
-            CType(InternalConstantNumeric7, InternalConstantNumeric).SingleValue = 1
+            InternalConstantNumeric7.SingleValue = 1
             CType(InternalConstantNumeric8, Block).Bounds = New Drawing.Rectangle(504, 360, 48, 12)
             InternalConstantNumeric8.Name = "ActivationDelay"
             CType(Not1, Block).Bounds = New Drawing.Rectangle(612, 216, 96, 48)

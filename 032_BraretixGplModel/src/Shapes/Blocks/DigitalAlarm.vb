@@ -183,12 +183,12 @@ Namespace Shapes.Blocks
             CType(StartDelay_Run1, Block).Bounds = New Drawing.Rectangle(648, 132, 96, 73)
             CType(InternalConstantNumeric9, Block).Bounds = New Drawing.Rectangle(564, 228, 48, 12)
             ' A value of 1 keeps StartDelay_Run1 permanently enabled.
-            CType(InternalConstantNumeric9, InternalConstantNumeric).SingleValue = 1
+            InternalConstantNumeric9.SingleValue = 1
             CType(StartDelay_Stop1, Block).Bounds = New Drawing.Rectangle(600, 552, 96, 73)
             CType(InternalConstantNumeric6, Block).Bounds = New Drawing.Rectangle(672, 684, 48, 12)
             CType(InternalConstantNumeric12, Block).Bounds = New Drawing.Rectangle(528, 624, 48, 12)
             ' A value of 1 keeps StartDelay_Stop1 permanently enabled.
-            CType(InternalConstantNumeric12, InternalConstantNumeric).SingleValue = 1
+            InternalConstantNumeric12.SingleValue = 1
             CType(InternalConstantNumeric7, Block).Bounds = New Drawing.Rectangle(504, 420, 48, 12)
             InternalConstantNumeric7.Name = "ActivationDelay"
             CType(Not_Status, Block).Bounds = New Drawing.Rectangle(192, 588, 96, 49)
