@@ -179,7 +179,7 @@ Namespace Configuration.ShortStack.Variables
                         index = index + 1
                     Next
                 Else
-                    queryPath = String.Format("{0}/{1}", GetTreeNodeBaseQueryPath(item.Owner), DirectCast(item, TreeNodeBase).Name)
+                    queryPath = String.Format("{0}/{1}", GetTreeNodeBaseQueryPath(item.Owner), item.Name)
                 End If
             Else
                 queryPath = String.Format("{0}\{1}", GetDataEntityQueryPath(item.OwnerEntity), item.Name)
@@ -197,7 +197,7 @@ Namespace Configuration.ShortStack.Variables
 
             Dim queryPath As String
             If TypeOf item.Owner Is TreeNodeBase Then
-                queryPath = String.Format("{0}/{1}", GetTreeNodeDisplayPath(DirectCast(item.Owner, TreeNodeBase)), DirectCast(item, TreeNodeBase).Name)
+                queryPath = String.Format("{0}/{1}", GetTreeNodeDisplayPath(DirectCast(item.Owner, TreeNodeBase)), item.Name)
             Else
                 queryPath = String.Format("{0}/{1}", DirectCast(item.OwnerEntity, INetworkObject).Path.Substring(DirectCast(DirectCast(item.OwnerEntity, INetworkObject).GetOwnerOfType(Of IDevice)(), INetworkObject).Path.Length + 1), item.Name)
             End If
