@@ -46,7 +46,7 @@ Namespace Configuration
                 Case ScalarPropertyType.Real32Bits
                     Return BinaryConverter.GetBytes(CType(m_Value, Single), endianness)
                 Case ScalarPropertyType.Real64Bits
-                    Return BinaryConverter.GetBytes(CType(m_Value, Double), endianness)
+                    Return BinaryConverter.GetBytes(m_Value, endianness)
                 Case ScalarPropertyType.SignedInteger8Bits, ScalarPropertyType.SignedInteger16Bits, ScalarPropertyType.SignedInteger32Bits, ScalarPropertyType.SignedInteger64Bits
                     Return BinaryConverter.GetBytes(CType(m_Value, Long), m_Size, endianness)
                 Case ScalarPropertyType.UnsignedInteger8Bits, ScalarPropertyType.UnsignedInteger16Bits, ScalarPropertyType.UnsignedInteger32Bits, ScalarPropertyType.UnsignedInteger64Bits
