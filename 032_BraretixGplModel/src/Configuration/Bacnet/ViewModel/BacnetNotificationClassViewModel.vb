@@ -122,10 +122,8 @@ Namespace Configuration.Bacnet.ViewModel
             ' The list is rebuilt from the model each time, in the model's destination order.
             Me.Recipients.Value.Clear()
 
-            Dim obj As BacnetDestinationProperty
             For Each objProp As BacnetDestinationProperty In model.Destinations.Elements
-                obj = CType(objProp, BacnetDestinationProperty)
-                Me.Recipients.Value.Add(CType(ViewModelManager.GetViewModelObject(obj), BacnetNotificationRecipientViewModel))
+                Me.Recipients.Value.Add(CType(ViewModelManager.GetViewModelObject(objProp), BacnetNotificationRecipientViewModel))
             Next
 
         End Sub
