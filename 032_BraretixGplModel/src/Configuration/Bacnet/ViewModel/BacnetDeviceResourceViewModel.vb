@@ -206,17 +206,17 @@ Namespace Configuration.Bacnet.ViewModel
         ''' list gives "Recipient 1".
         ''' </summary>
         Private Function GeteDestinatioName(items As [Shared].Properties.ObjectPropertyContainerCollection(Of BacnetRecipientViewModel)) As String
-            Dim name As List(Of String) = New List(Of String)()
-            Dim nc As Integer = items.Count + 1
+            Dim namesList As List(Of String) = New List(Of String)()
+            Dim index As Integer = items.Count + 1
             For Each recipient As BacnetRecipientViewModel In items
-                name.Add(recipient.Name.Value)
+                namesList.Add(recipient.Name.Value)
             Next
 
-            While name.Contains("Recipient " & nc)
-                nc -= 1
+            While namesList.Contains("Recipient " & index)
+                index -= 1
             End While
 
-            Return "Recipient " & nc
+            Return "Recipient " & index
         End Function
         ''' <summary>
         ''' Each name is removed before its recipient because its index comes from the recipient's
