@@ -128,8 +128,8 @@ Namespace Configuration.Common
       If mod0 IsNot Nothing Then
         ' Only Bit and Update registers carry bitfields. The first bitfield with that name, in
         ' register order, is returned.
-        For Each standarExtesionInfo In From r In mod0.GenericExtensionRegisterDataInfos Where (r.DataType = GenericExtensionRegisterDataType.Bit OrElse r.DataType = GenericExtensionRegisterDataType.Update) AndAlso r.ReadWrite = registerReadWrite
-          For Each genExtInfo In standarExtesionInfo.Bitfields.Where(Function(b) String.Equals(b.Name, bitFieldName, StringComparison.InvariantCulture))
+        For Each registerDataInfo In From r In mod0.GenericExtensionRegisterDataInfos Where (r.DataType = GenericExtensionRegisterDataType.Bit OrElse r.DataType = GenericExtensionRegisterDataType.Update) AndAlso r.ReadWrite = registerReadWrite
+          For Each genExtInfo In registerDataInfo.Bitfields.Where(Function(b) String.Equals(b.Name, bitFieldName, StringComparison.InvariantCulture))
             Return genExtInfo
           Next
         Next
