@@ -19,9 +19,9 @@ Namespace Shapes.Blocks
         End Function
         Public Overrides Function GetStandardValues(ByVal context As System.ComponentModel.ITypeDescriptorContext) As System.ComponentModel.TypeConverter.StandardValuesCollection
             Dim objectNames As New List(Of String)
-            Dim restmp As ShortStackGenericLonMarkObjectResource = CType(CType(context.Instance, ShortStack.ShortStackGenericLonMarkObject).Project.ResourceManager.CreateInactiveResource(GetType(ShortStackGenericLonMarkObjectResource), 0), ShortStackGenericLonMarkObjectResource)
-            For Each objec In restmp.LonMarkObjects
-                objectNames.Add(objec.DisplayName)
+            Dim lonMarkObjectResource As ShortStackGenericLonMarkObjectResource = CType(CType(context.Instance, ShortStack.ShortStackGenericLonMarkObject).Project.ResourceManager.CreateInactiveResource(GetType(ShortStackGenericLonMarkObjectResource), 0), ShortStackGenericLonMarkObjectResource)
+            For Each lonMarkObject In lonMarkObjectResource.LonMarkObjects
+                objectNames.Add(lonMarkObject.DisplayName)
             Next
             Return New StandardValuesCollection(objectNames)
         End Function
