@@ -326,10 +326,10 @@ Public Class BacnetWirelessModule
 
         ' RSSI is reported against the first wireless input's index. The result is -1 when the
         ' module has no inputs, and a bound resource is required.
-        Dim wirelessSprotRes = IndexProperty.Resource.GetRelationsAsSource(GetType(BacnetWirelessInputResource))
+        Dim wirelessInputRelations = IndexProperty.Resource.GetRelationsAsSource(GetType(BacnetWirelessInputResource))
 
-        If wirelessSprotRes.Count > 0 Then
-            Return wirelessSprotRes.Item(0).ToResource.Index
+        If wirelessInputRelations.Count > 0 Then
+            Return wirelessInputRelations.Item(0).ToResource.Index
         End If
 
         Return -1
