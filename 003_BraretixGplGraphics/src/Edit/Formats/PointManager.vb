@@ -402,11 +402,11 @@ Namespace Edit.Formats
             If m_IsSnapOn Then
                 If bound > 0 Then
                     Dim snapValue As Integer = CInt(Math.Truncate(value / bound) * bound)
-                    Dim deemi As Integer = CInt(bound \ 2)
+                    Dim halfBound As Integer = CInt(bound \ 2)
                     Dim delta As Single = value - snapValue
-                    If delta > deemi Then
+                    If delta > halfBound Then
                         Return snapValue + bound
-                    ElseIf delta >= -deemi AndAlso delta <= deemi Then
+                    ElseIf delta >= -halfBound AndAlso delta <= halfBound Then
                         Return snapValue
                     Else
                         Return snapValue - bound
