@@ -987,10 +987,10 @@ Namespace Edit.Links
             If ps.GetUpperBound(0) > 4 Then
                 ps = OptimizePath(ps)
                 MinimizeMiddlePoint(ps)
-                ps = EnverseVector(ps)
+                ps = ReverseVector(ps)
                 ps = OptimizePath(ps)
                 MinimizeMiddlePoint(ps)
-                ps = EnverseVector(ps)
+                ps = ReverseVector(ps)
             End If
 
             Return ps
@@ -1005,10 +1005,10 @@ Namespace Edit.Links
             If ps.GetUpperBound(0) > 4 Then
                 ps = OptimizeIndexPath(ps)
                 MinimizeMiddleIndexPoint(ps)
-                ps = EnverseVector(ps)
+                ps = ReverseVector(ps)
                 ps = OptimizeIndexPath(ps)
                 MinimizeMiddleIndexPoint(ps)
-                ps = EnverseVector(ps)
+                ps = ReverseVector(ps)
             End If
 
             Return ps
@@ -1142,26 +1142,26 @@ Namespace Edit.Links
         ''' <summary>
         ''' Returns a reversed copy and leaves the input array as it was.
         ''' </summary>
-        Friend Function EnverseVector(ByVal ps As PointF()) As PointF()
-            Dim evl As Int32 = ps.GetUpperBound(0)
-            Dim enverse(evl) As PointF
+        Friend Function ReverseVector(ByVal ps As PointF()) As PointF()
+            Dim upperBound As Int32 = ps.GetUpperBound(0)
+            Dim reversed(upperBound) As PointF
 
-            For i = 0 To evl
-                enverse(i) = ps(evl - i)
+            For i = 0 To upperBound
+                reversed(i) = ps(upperBound - i)
             Next
 
-            Return enverse
+            Return reversed
         End Function
 
-        Friend Function EnverseVector(ByVal ps As Point()) As Point()
-            Dim evl As Int32 = ps.GetUpperBound(0)
-            Dim enverse(evl) As Point
+        Friend Function ReverseVector(ByVal ps As Point()) As Point()
+            Dim upperBound As Int32 = ps.GetUpperBound(0)
+            Dim reversed(upperBound) As Point
 
-            For i = 0 To evl
-                enverse(i) = ps(evl - i)
+            For i = 0 To upperBound
+                reversed(i) = ps(upperBound - i)
             Next
 
-            Return enverse
+            Return reversed
         End Function
 
         ''' <summary>
