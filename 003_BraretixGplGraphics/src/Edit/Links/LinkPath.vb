@@ -2164,14 +2164,14 @@ Namespace Edit.Links
       ' The value initiative of the path, we benefit from above fact that the value are calculated according to Cartesian coordinates and the increasing 
       ' of the of the Y value is inverse proportional to the upward of the height
 
-      Dim highHeigh As Integer = Index(0).Y
+      Dim currentRow As Integer = Index(0).Y
       ' Y grows downward. highHigh is the smallest Y the path may reach and lowHigh the largest;
       ' both start at the current row, which means no movement. low and high are the rows just
       ' above and below, clamped to the field bounds.
-      Dim low As Integer = Math.Max(OutputLinkManager.Fields.VerticalLowerBound, highHeigh - 1)
-      Dim high As Integer = Math.Min(OutputLinkManager.Fields.VerticalUpperBound, highHeigh + 1)
-      Dim highHigh As Integer = highHeigh
-      Dim lowHigh As Integer = highHeigh
+      Dim low As Integer = Math.Max(OutputLinkManager.Fields.VerticalLowerBound, currentRow - 1)
+      Dim high As Integer = Math.Min(OutputLinkManager.Fields.VerticalUpperBound, currentRow + 1)
+      Dim highHigh As Integer = currentRow
+      Dim lowHigh As Integer = currentRow
       Dim hasParaToUp As Boolean = False
       Dim hasParaToDown As Boolean = False
       Dim hasSameParentToUp As Boolean = False
@@ -2277,34 +2277,34 @@ Namespace Edit.Links
       If Not hasSameParentToUp Then
         If hasParaToUp Then
           If Not OutputLinkManager.Fields.GetMaxIndexVertical(indexeEnd, low, highHigh, highHigh, av) Then
-            highHigh = highHeigh
+            highHigh = currentRow
           End If
         Else
-          If Not OutputLinkManager.Fields.GetMaxIndexVertical(indexeEnd, low, Math.Max(highHeigh - 40, OutputLinkManager.Fields.VerticalLowerBound), highHigh, av) Then
-            highHigh = highHeigh
+          If Not OutputLinkManager.Fields.GetMaxIndexVertical(indexeEnd, low, Math.Max(currentRow - 40, OutputLinkManager.Fields.VerticalLowerBound), highHigh, av) Then
+            highHigh = currentRow
           Else
             If Not OutputLinkManager.Fields.GetMaxIndexVertical(indexStart, low, highHigh, highHigh, av) Then
-              highHigh = highHeigh
+              highHigh = currentRow
             End If
           End If
         End If
       ElseIf Not hasParaToUp AndAlso Not OutputLinkManager.Fields.GetMaxIndexVertical(indexStart, low, highHigh, highHigh, av) Then
-        highHigh = highHeigh
+        highHigh = currentRow
       End If
       If Not hasSameParentToDown Then
         If hasParaToDown Then
           If Not OutputLinkManager.Fields.GetMaxIndexVertical(indexeEnd, high, lowHigh, lowHigh, av) Then
-            lowHigh = highHeigh
+            lowHigh = currentRow
           End If
         Else
-          If Not OutputLinkManager.Fields.GetMaxIndexVertical(indexeEnd, high, Math.Min(highHeigh + 40, OutputLinkManager.Fields.VerticalUpperBound), lowHigh, av) Then
-            lowHigh = highHeigh
+          If Not OutputLinkManager.Fields.GetMaxIndexVertical(indexeEnd, high, Math.Min(currentRow + 40, OutputLinkManager.Fields.VerticalUpperBound), lowHigh, av) Then
+            lowHigh = currentRow
           ElseIf Not OutputLinkManager.Fields.GetMaxIndexVertical(indexStart, high, lowHigh, lowHigh, av) Then
-            lowHigh = highHeigh
+            lowHigh = currentRow
           End If
         End If
       ElseIf Not hasParaToDown AndAlso Not OutputLinkManager.Fields.GetMaxIndexVertical(indexStart, high, lowHigh, lowHigh, av) Then
-        lowHigh = highHeigh
+        lowHigh = currentRow
       End If
       ' Equal limits leave no row to try.
       If highHigh = lowHigh Then
@@ -2313,9 +2313,9 @@ Namespace Edit.Links
       ' Candidate rows come from PointManager.GetIndexArray over the two limits. The current row
       ' is skipped, and the first row whose segment between the end X and start X is free is
       ' returned.
-      Dim arr() As Integer = PointManager.GetIndexArray(highHigh, lowHigh, highHeigh)
+      Dim arr() As Integer = PointManager.GetIndexArray(highHigh, lowHigh, currentRow)
       For Each sol As Integer In arr
-        If sol <> highHeigh AndAlso OutputLinkManager.Fields.IsHorizontalAvailable(sol, indexeEnd, indexStart) Then
+        If sol <> currentRow AndAlso OutputLinkManager.Fields.IsHorizontalAvailable(sol, indexeEnd, indexStart) Then
           solution = sol
           Return True
         End If
