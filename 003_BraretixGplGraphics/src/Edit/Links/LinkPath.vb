@@ -732,7 +732,7 @@ Namespace Edit.Links
     ''' Counts the changes between horizontal and vertical from this path to Root; Root counts 0.
     ''' </summary>
     Public Function GetDimension() As Integer
-      If CType(Me, Object) Is OutputLinkManager.Root Then
+      If Me Is OutputLinkManager.Root Then
         Return 0
       Else
         Return Parent.GetDimension() + IIf(Type <> Parent.Type, 1, 0)
@@ -744,7 +744,7 @@ Namespace Edit.Links
     ''' differ, ordered from this path toward Root.
     ''' </summary>
     Public Sub CreatePath(ByVal items As List(Of PointF), ByVal indexItems As List(Of Point))
-      If CType(Me, Object) IsNot OutputLinkManager.Root Then
+      If Me IsNot OutputLinkManager.Root Then
         If Logger.IsDebugEnabled Then
           If Parent Is Nothing Then
             Logger.Debug("Error to create path: Parent is Nothing: Me {0} ", ToString())
@@ -870,7 +870,7 @@ Namespace Edit.Links
           Logger.Debug(String.Format("Bad connection: Path {0} - {1} : Parent {2} - {3}", GetStartIndexByDirection().ToString(), GetEndIndexByDirection().ToString(), parent.GetStartIndexByDirection().ToString(), parent.GetEndIndexByDirection().ToString()))
         End If
       End If
-      If CType(Me, Object) Is parent Then                                                     ' not really necessary but saver that the code 
+      If Me Is parent Then                                                                    ' not really necessary but saver that the code 
         Return Me
       End If
       Me.Parent = parent                                                                        ' one path is only child of the same parent
@@ -914,7 +914,7 @@ Namespace Edit.Links
     ''' even when this path is not registered. Grid cells are not freed here.
     ''' </summary>
     Friend Sub Unregister()
-      If Not CType(Me, Object) Is OutputLinkManager.Root AndAlso Not ShouldntRemoved Then
+      If Not Me Is OutputLinkManager.Root AndAlso Not ShouldntRemoved Then
         If Not Parent Is Nothing Then
           Parent(Direction) = Nothing
         End If
@@ -1021,7 +1021,7 @@ Namespace Edit.Links
       ' Reverses the parent chain from this path up to root. Each step flips Direction, hands its
       ' other children to newParent, and hangs itself under newParent before recursing with the
       ' old parent.
-      If CType(Me, Object) Is root AndAlso CType(newParent, Object) IsNot Me Then
+      If Me Is root AndAlso newParent IsNot Me Then
         newParent.Inherit(Me)
       Else
         Direction = GetDualDirection()
@@ -1055,7 +1055,7 @@ Namespace Edit.Links
       OutputLinkManager = owner
       ClearChilden()
       Direction = GetDualDirection()
-      If CType(Me, Object) Is root Then
+      If Me Is root Then
         Register(newParent)
       Else
         Parent.SupperSwitch(root, owner, Me)
@@ -1080,7 +1080,7 @@ Namespace Edit.Links
       OutputLinkManager.Remove(Me)
       OutputLinkManager = owner
       Register()
-      If CType(Me, Object) IsNot root Then
+      If Me IsNot root Then
         Parent.Integration(root, owner)
       End If
     End Sub
@@ -1341,7 +1341,7 @@ Namespace Edit.Links
     ''' not be Root; otherwise this path needs a child. The combined child count may be at most 3.
     ''' </summary>
     Private Function IsOperableHorizontal(ByVal cornerIsAtEnd As Boolean, ByVal neighborDirection As Enums.Sides) As Boolean
-      If CType(Me, Object) Is OutputLinkManager.Root OrElse
+      If Me Is OutputLinkManager.Root OrElse
           Type = PathType.Horizontal OrElse
           Parent.Direction = Direction OrElse
           HasChild(Direction) OrElse
@@ -1379,7 +1379,7 @@ Namespace Edit.Links
     ''' </summary>
     Private Function IsOperableVertical(ByVal cornerIsAtEnd As Boolean, ByVal neighborDirection As Enums.Sides) As Boolean
 
-      If CType(Me, Object) Is OutputLinkManager.Root OrElse
+      If Me Is OutputLinkManager.Root OrElse
           Type = PathType.Vertical OrElse
           Parent.Direction = Direction OrElse
           HasChild(Direction) OrElse
@@ -2540,7 +2540,7 @@ Namespace Edit.Links
     ''' True when root is this path or an ancestor below Root.
     ''' </summary>
     Public Function IsGrandParent(root As LinkPath) As Boolean
-      If CType(Me, Object) Is root Then
+      If Me Is root Then
         Return True
       End If
       If Parent IsNot Nothing AndAlso CType(Parent, Object) IsNot OutputLinkManager.Root Then
@@ -2599,7 +2599,7 @@ Namespace Edit.Links
     Public Sub Allocate(ByVal root As LinkPath)
       Allocate()
       Register()
-      If CType(Me, Object) IsNot root Then
+      If Me IsNot root Then
         Parent.Allocate(root)
       End If
       If Parent IsNot Nothing Then
