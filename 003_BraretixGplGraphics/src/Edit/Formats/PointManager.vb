@@ -556,19 +556,19 @@ Namespace Edit.Formats
 
         ''' <summary>
         ''' Reuses the one corner table for all four corners by swapping X and Y and mirroring
-        ''' against the right and bottom edges. points must hold 4 * nomberRounder entries and ps
-        ''' nomberRounder.
+        ''' against the right and bottom edges. points must hold 4 * pointsPerCorner entries and ps
+        ''' pointsPerCorner.
         ''' </summary>
-        Private Shared Sub InitializePolygon(ByVal points() As PointF, ByVal rect As RectangleF, ByVal nomberRounder As Integer, ByVal ps() As PointF)
-            For i As Integer = 0 To nomberRounder - 1
+        Private Shared Sub InitializePolygon(ByVal points() As PointF, ByVal rect As RectangleF, ByVal pointsPerCorner As Integer, ByVal ps() As PointF)
+            For i As Integer = 0 To pointsPerCorner - 1
                 points(i).X = rect.X + ps(i).X
                 points(i).Y = rect.Y + ps(i).Y
-                points(i + nomberRounder).X = rect.X + rect.Width - ps(i).Y
-                points(i + nomberRounder).Y = rect.Y + ps(i).X
-                points(i + 2 * nomberRounder).X = rect.X + rect.Width - ps(i).X
-                points(i + 2 * nomberRounder).Y = rect.Y + rect.Height - ps(i).Y
-                points(i + 3 * nomberRounder).X = rect.X + ps(i).Y
-                points(i + 3 * nomberRounder).Y = rect.Y + rect.Height - ps(i).X
+                points(i + pointsPerCorner).X = rect.X + rect.Width - ps(i).Y
+                points(i + pointsPerCorner).Y = rect.Y + ps(i).X
+                points(i + 2 * pointsPerCorner).X = rect.X + rect.Width - ps(i).X
+                points(i + 2 * pointsPerCorner).Y = rect.Y + rect.Height - ps(i).Y
+                points(i + 3 * pointsPerCorner).X = rect.X + ps(i).Y
+                points(i + 3 * pointsPerCorner).Y = rect.Y + rect.Height - ps(i).X
             Next
         End Sub
 
