@@ -1514,7 +1514,7 @@ Public Class Shape
             'For Each items of the previous collection
             For Each shape In it
 
-                '09/09/2014 - Gdn-7200 - Test on add to the neighborship empty point:
+                ' Only a shape at the same X location is added to the neighborship:
                 If shape.Location.X = Location.X Then
 
                     ' A second bottom neighbour turns neighborship off for the whole manager.
