@@ -748,8 +748,7 @@ Namespace Edit.Links
             Dim secondIndex = Me.m_GlobalManager.Fields.GetIndexByValueWidth(intersect.X + intersect.Y)
             Dim inputRegion = New InputRegion(m_GlobalManager.Fields.GetIndexByValueWidth((regionFrom.InLocation.X)), m_GlobalManager.Fields.GetIndexByValueHeight((regionFrom.InLocation.Y)), regionFrom.Paths.VerticalLowerBoundIndex, regionFrom.Paths.VerticalUpperBoundIndex)
             Dim outputRegion = New OutputRegion(firstIndex, secondIndex, inputRegion.LowerBound, inputRegion.SupperBound)
-            Dim regionPath = regionFrom.Paths.GetRegionPath(outputRegion, inputRegion, regionFrom.Direction, direction)
-            Return regionPath
+            Return regionFrom.Paths.GetRegionPath(outputRegion, inputRegion, regionFrom.Direction, direction)
         End Function
 
         ''' <summary>
