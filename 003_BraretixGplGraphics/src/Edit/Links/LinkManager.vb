@@ -1898,7 +1898,7 @@ Namespace Edit.Links
                         Return {Nothing}
                     End If
                 Case Else
-                    defaultIndex = Math.Max(CInt(0), CInt((p1.X - 40)))
+                    defaultIndex = Math.Max(0, CInt((p1.X - 40)))
                     ' Set before the probe, so ConnectToInput has the blocked stretch even when
                     ' this returns no route.
                     outputOccupiedValue.Point = New Point() {inputIndex, New Point(defaultIndex, inputIndex.Y)}
