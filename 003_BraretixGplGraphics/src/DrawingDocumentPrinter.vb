@@ -34,10 +34,10 @@ Public Class DrawingDocumentPrinter
 
     ''' <summary>
     ''' The printer builds and owns its own GlobalManager, given a 7 pt Tahoma font and Nothing
-    ''' for the other arguments. Dispose releases it. Regular Or Regular is simply Regular.
+    ''' for the other arguments. Dispose releases it.
     ''' </summary>
     Public Sub New(document As IDrawingDocument)
-        Dim vFont As New Font("Tahoma", 7, FontStyle.Regular Or FontStyle.Regular, GraphicsUnit.Point, CType(0, Byte))
+        Dim vFont As New Font("Tahoma", 7, FontStyle.Regular, GraphicsUnit.Point, CType(0, Byte))
         GlobalManager = New GlobalManager(vFont, Nothing, Nothing, Nothing, Nothing)
         GlobalManager.Document = document
     End Sub
