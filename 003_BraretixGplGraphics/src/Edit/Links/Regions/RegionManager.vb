@@ -295,7 +295,7 @@ Partial Public Class RegionManager
   ''' rgTop and rgBottom are the ends of a vertical chain being merged into newRegion. Each outer
   ''' neighbour drops its link to the old end before it gains newRegion.
   ''' </summary>
-  Private Sub UpdateNeighboroot(ByVal rgTop As RegionRectangle, _
+  Private Sub UpdateNeighbors(ByVal rgTop As RegionRectangle, _
                         ByVal rgBottom As RegionRectangle, _
                         ByVal newRegion As RegionRectangle)
     Dim item As RegionRectangle
@@ -404,7 +404,7 @@ Partial Public Class RegionManager
             New Rectangle(itemTop.Bounds.Location, _
                           New Size(itemTop.Bounds.Width, height)), _
             m_GlobalManager)
-        Me.UpdateNeighboroot(itemTop, itemBottom, newItem)
+        Me.UpdateNeighbors(itemTop, itemBottom, newItem)
         itemTop.IsTraited = False
         itemBottom.IsTraited = False
         removed.Add(itemTop)
