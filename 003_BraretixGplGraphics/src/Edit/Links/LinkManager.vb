@@ -1031,10 +1031,6 @@ Namespace Edit.Links
         ''' marked IsChecked keep their paths.
         ''' </summary>
         Private Sub GetLinks(ByVal outputPort As OutputPort, ByVal listDestination As RegionCollection)
-            Dim l = m_GlobalManager.PointManager.Size(Sizes.Intersection)
-            Dim regionlinkl = l.Width
-            Dim m_Fields = m_GlobalManager.Fields
-
             For Each destinationRegion In listDestination
                 Dim length = destinationRegion.PathLength
 
