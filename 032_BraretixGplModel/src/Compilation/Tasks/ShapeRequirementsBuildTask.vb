@@ -59,8 +59,8 @@ Namespace Compilation.Tasks
       ' Resource limits are checked only for ISelfResourceManageable shapes. Disabled properties
       ' are skipped.
       If TypeOf shape Is ISelfResourceManageable Then
-        For Each propriety As ShapeProperty In shape.Properties
-          Dim lrp As LimitedResourceProperty = TryCast(propriety, LimitedResourceProperty)
+        For Each shapeProperty As ShapeProperty In shape.Properties
+          Dim lrp As LimitedResourceProperty = TryCast(shapeProperty, LimitedResourceProperty)
           If lrp IsNot Nothing AndAlso lrp.Enabled Then
             ' A negative Index with AutoAssign on is reported as an invalid index.
             If (lrp.Index < 0 AndAlso lrp.AutoAssign) Then
