@@ -31,7 +31,7 @@ Namespace Shapes
             Dim max As Long = Math.Max(startIndex, endIndex)
             For i = max To Math.Min(startIndex, endIndex) Step -1
                 Dim s1 As Integer = Tool.CompareShapesOnLeftTop(Item(i), x)
-                If s1 <> 1 Then
+                If s1 <> Tool.GreaterThan Then
                     Return i + 1
                 End If
             Next
@@ -77,9 +77,9 @@ Namespace Shapes
             Dim cnt As Long = Count \ 2
             While min - max >= 5
                 Dim s1 As Integer = Tool.CompareShapesOnLeftTop(Item(cnt), x)
-                If s1 = -1 Then
+                If s1 = Tool.LessThan Then
                     max = cnt
-                ElseIf s1 = 1 Then
+                ElseIf s1 = Tool.GreaterThan Then
                     min = cnt
                 Else
                     Return cnt

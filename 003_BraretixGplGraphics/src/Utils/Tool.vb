@@ -13,19 +13,19 @@ Public MustInherit Class Tool
     ''' Comparison(Of Shape) for List.Sort. Returns -1, 0 or 1.
     ''' </summary>
     Public Shared Function CompareShapesOnLocation(x As Shape, y As Shape) As Integer
-        Dim returnValue As Integer = 0
+        Dim returnValue As Integer = EqualTo
 
         Select Case x.Location.Y
             Case Is < y.Location.Y
-                returnValue = -1
+                returnValue = LessThan
             Case Is > y.Location.Y
-                returnValue = 1
+                returnValue = GreaterThan
             Case Else
                 Select Case x.Location.X
                     Case Is < y.Location.X
-                        returnValue = -1
+                        returnValue = LessThan
                     Case Is > y.Location.X
-                        returnValue = 1
+                        returnValue = GreaterThan
                 End Select
         End Select
 
@@ -36,13 +36,13 @@ Public MustInherit Class Tool
     ''' Orders by the sum X + Y, so (10, 30) and (30, 10) both give 40 and compare as equal.
     ''' </summary>
     Public Shared Function CompareShapesOnLeftTop(x As Shape, y As Shape) As Integer
-        Dim returnValue As Integer = 0
+        Dim returnValue As Integer = EqualTo
 
         Select Case x.Location.Y + x.Location.X
             Case Is < y.Location.Y + y.Location.X
-                returnValue = -1
+                returnValue = LessThan
             Case Is > y.Location.Y + y.Location.X
-                returnValue = 1
+                returnValue = GreaterThan
         End Select
 
         Return returnValue
