@@ -1708,11 +1708,11 @@ Namespace Edit.Formats
             Me(Locations.Page) = GetCenteredLocation(Me(Locations.Page), Size(Sizes.Page), Size(Sizes.Window))
         End Sub
         Private Function GetCenteredLocation(ByVal point As Point, ByVal childSize As Size, ByVal parentSize As Size) As Point
-            Const CharmingFlaw As Integer = 0
+            Const FitThreshold As Integer = 0
             ' Halved with integer division before dividing by Percent.
             Dim xCenter As Single = ((parentSize.Width - childSize.Width * Percent - IIf(m_VScrollbar.Visible, m_VScrollbar.Width, 0)) \ 2) / Percent
             Dim yCenter As Single = ((parentSize.Height - childSize.Height * Percent - IIf(m_HScrollbar.Visible, m_HScrollbar.Height, 0)) \ 2) / Percent
-            Return New Point(CInt(IIf(xCenter > CharmingFlaw, xCenter, point.X)), CInt(IIf(yCenter > CharmingFlaw, yCenter, point.Y)))
+            Return New Point(CInt(IIf(xCenter > FitThreshold, xCenter, point.X)), CInt(IIf(yCenter > FitThreshold, yCenter, point.Y)))
         End Function
     End Class
 End Namespace
