@@ -332,7 +332,7 @@ Namespace Edit.Links
       ' Example: a horizontal of length 6 under a vertical of length 4 that sits under Root gives
       ' 6 + 4 + 10 = 20. Every ancestor must be linked up to Root.
       Dim result As Integer
-      If CType(Parent, Object) Is OutputLinkManager.Root Then
+      If Parent Is OutputLinkManager.Root Then
         result = Length
       ElseIf Type <> Parent.Type Then
         result = Length + Parent.GetPathLength() + 10
@@ -996,7 +996,7 @@ Namespace Edit.Links
       For i As Enums.Sides = Enums.Sides.Top To Enums.Sides.Bottom
         If path.HasChild(i) Then
           Dim tmp As LinkPath = path(i)
-          If CType(tmp, Object) IsNot Me Then
+          If tmp IsNot Me Then
             tmp.Register(Me)
             path(i) = Nothing
           End If
@@ -1238,7 +1238,7 @@ Namespace Edit.Links
     End Function
 
     Public Function IsDualPath(ByVal path As LinkPath) As Boolean
-      If CType(path, Object) Is Parent Then
+      If path Is Parent Then
         Return True
       Else
         For side As Enums.Sides = Enums.Sides.Top To Enums.Sides.Bottom
@@ -1286,9 +1286,9 @@ Namespace Edit.Links
     ''' Returns False when path is neither Parent nor this path's child in path's direction.
     ''' </summary>
     Public Function IsNeighbor(ByVal path As LinkPath) As Boolean
-      If CType(path, Object) Is Parent Then
+      If path Is Parent Then
         Return True
-      ElseIf CType(path, Object) Is Me(path.Direction) Then
+      ElseIf path Is Me(path.Direction) Then
         Return True
       End If
     End Function
@@ -1349,7 +1349,7 @@ Namespace Edit.Links
         Return False
       End If
       If cornerIsAtEnd Then
-        If CType(Parent, Object) Is OutputLinkManager.Root Then
+        If Parent Is OutputLinkManager.Root Then
           Return False
         End If
       ElseIf Not HasChild() Then
@@ -1365,7 +1365,7 @@ Namespace Edit.Links
     Public Sub Remove()
       If Not ShouldntRemoved Then
         Unregister()
-        If Not Parent.HasChild AndAlso CType(Parent, Object) IsNot OutputLinkManager.Root Then
+        If Not Parent.HasChild AndAlso Parent IsNot OutputLinkManager.Root Then
           Parent.Remove()
         End If
       End If
@@ -1391,7 +1391,7 @@ Namespace Edit.Links
         If HasChild() AndAlso Not Parent.HasChild(neighborDirection) Then
           Return True
         End If
-      ElseIf CType(Parent, Object) IsNot OutputLinkManager.Root AndAlso Not HasChild(GetDualDirection(neighborDirection)) Then
+      ElseIf Parent IsNot OutputLinkManager.Root AndAlso Not HasChild(GetDualDirection(neighborDirection)) Then
         Return True
       End If
       Return False
@@ -1402,7 +1402,7 @@ Namespace Edit.Links
     ''' together with two on Parent are refused.
     ''' </summary>
     Private Function IsOperableTypeN(ByVal index As Enums.Sides) As Boolean
-      If CType(Parent, Object) Is OutputLinkManager.Root Then
+      If Parent Is OutputLinkManager.Root Then
         Return False
       End If
       For Each side As Enums.Sides In GetVerticalDirections(index)
@@ -1425,7 +1425,7 @@ Namespace Edit.Links
     Public Function MoveTypeNHorizontally(ByVal operation As OutputLinkManager.OperationTriple) As Boolean
       If operation.ExtremeChild IsNot Nothing Then
         Dim tmp As LinkPath = operation.ExtremeChild
-        While CType(tmp, Object) IsNot Me
+        While tmp IsNot Me
           tmp.MoveHorizontally(operation.Solution)
           tmp = tmp.Parent
         End While
@@ -1436,7 +1436,7 @@ Namespace Edit.Links
         tmp.MoveHorizontally(operation.Solution)
         ' Parent is moved too: the loop moves each path after stepping to it, including the one
         ' that ends the loop.
-        Do While CType(tmp, Object) IsNot Parent
+        Do While tmp IsNot Parent
           tmp = tmp(Direction)
           tmp.MoveHorizontally(operation.Solution)
         Loop
@@ -1450,7 +1450,7 @@ Namespace Edit.Links
     Public Function MoveTypeNVertically(ByVal operation As OutputLinkManager.OperationTriple) As Boolean
       If operation.ExtremeChild IsNot Nothing Then
         Dim tmp As LinkPath = operation.ExtremeChild
-        While CType(tmp, Object) IsNot Me
+        While tmp IsNot Me
           tmp.MoveVertically(operation.Solution)
           tmp = tmp.Parent
         End While
@@ -1459,7 +1459,7 @@ Namespace Edit.Links
       If operation.ExtremeParent IsNot Nothing Then
         Dim tmp As LinkPath = operation.ExtremeParent
         tmp.MoveVertically(operation.Solution)
-        Do While CType(tmp, Object) IsNot Parent
+        Do While tmp IsNot Parent
           tmp = tmp(Direction)
           tmp.MoveVertically(operation.Solution)
         Loop
@@ -1499,14 +1499,14 @@ Namespace Edit.Links
       Dim terminus, extreme As Point
       ' A TerminusParent or Terminus that is this path's Parent is measured at its start, the end
       ' away from this path; any other path is measured at its end.
-      If CType(operation.TerminusParent, Object) Is Parent Then
+      If operation.TerminusParent Is Parent Then
         extreme = operation.TerminusParent.GetStartIndexByDirection()
       Else
         extreme = operation.TerminusParent.GetEndIndexByDirection()
 
       End If
 
-      If CType(operation.Terminus, Object) Is Parent Then
+      If operation.Terminus Is Parent Then
         terminus = operation.Terminus.GetStartIndexByDirection()
       Else
         terminus = operation.Terminus.GetEndIndexByDirection()
@@ -1552,7 +1552,7 @@ Namespace Edit.Links
     ''' SoloSolution.
     ''' </summary>
     Public Function CanMoveTypeNVertically(ByVal operation As OutputLinkManager.OperationTriple) As Boolean
-      If CType(Parent, Object) Is OutputLinkManager.Root OrElse (
+      If Parent Is OutputLinkManager.Root OrElse (
           Parent.Direction <> Direction AndAlso
           Parent.HasChild(GetDualDirection(Direction))) Then
         Return False
@@ -1699,7 +1699,7 @@ Namespace Edit.Links
     ''' </summary>
     Public Function CanMoveTypeNHorizontally(ByVal operation As OutputLinkManager.OperationTriple) As Boolean
       Dim extraIndex As Integer
-      If CType(Parent, Object) Is OutputLinkManager.Root OrElse (
+      If Parent Is OutputLinkManager.Root OrElse (
           Parent.Direction <> Direction AndAlso
           Parent.HasChild(GetDualDirection(Direction))) Then
         Return False
@@ -1869,7 +1869,7 @@ Namespace Edit.Links
       '  the movement of parent's  child in direction and/or the movement of the parent  in a parallel direction and "bound" parameter contains the approximate limite 
       ' - Pending paths
       '   If  "this" path is moving leftward in way to excess the parent end,then it stops at the end of the parent
-      If CType(Parent, Object) Is OutputLinkManager.Root Then
+      If Parent Is OutputLinkManager.Root Then
         Return False
       End If
 
@@ -2119,13 +2119,13 @@ Namespace Edit.Links
     Public Function CanHorizontallyMove(ByVal reference As LinkPath, ByRef solution As Integer) As Boolean
       ' Is Operable says wheyther the path low of the parent tree is sufficient to allows the movement on this path
       '
-      If NumberOfChildren = 0 OrElse (CType(Parent, Object) Is OutputLinkManager.Root) OrElse Type <> PathType.Vertical Then
+      If NumberOfChildren = 0 OrElse (Parent Is OutputLinkManager.Root) OrElse Type <> PathType.Vertical Then
         Return False
       End If
       Dim corner As Point
       Dim operation As New OutputLinkManager.Operation(Me, reference)
 
-      If CType(reference, Object) Is Parent Then
+      If reference Is Parent Then
         corner = GetStartIndexByDirection()
         corner.Y += IIf(Direction = Enums.Sides.Top, -1, 1)
         ' Example: reference is Parent, Direction Bottom, Parent going Left, start (10,4). The
@@ -2154,7 +2154,7 @@ Namespace Edit.Links
     Public Function CanVerticallyMove(ByRef solution As Integer) As Boolean
 
 
-      If NumberOfChildren = 0 OrElse (CType(Parent, Object) Is OutputLinkManager.Root) OrElse Type <> PathType.Horizontal OrElse ShouldntRemoved Then
+      If NumberOfChildren = 0 OrElse (Parent Is OutputLinkManager.Root) OrElse Type <> PathType.Horizontal OrElse ShouldntRemoved Then
         Return False
       End If
       If Parent.Type = PathType.Horizontal OrElse HasChild(Direction) OrElse Parent.HasChild(GetDualDirection()) Then
@@ -2543,7 +2543,7 @@ Namespace Edit.Links
       If Me Is root Then
         Return True
       End If
-      If Parent IsNot Nothing AndAlso CType(Parent, Object) IsNot OutputLinkManager.Root Then
+      If Parent IsNot Nothing AndAlso Parent IsNot OutputLinkManager.Root Then
         Return Parent.IsGrandParent(root)
       End If
       Return False
@@ -2688,7 +2688,7 @@ Namespace Edit.Links
     End Function
 
     Public Sub PrintConnectionError()
-      If CType(Parent, Object) IsNot OutputLinkManager.Root Then
+      If Parent IsNot OutputLinkManager.Root Then
         Parent.PrintConnectionError()
       End If
     End Sub
@@ -2846,7 +2846,7 @@ Namespace Edit.Links
                                GetEndIndexByDirection.ToString())
         End If
       Else
-        If CType(Parent, Object) Is OutputLinkManager.Root Then
+        If Parent Is OutputLinkManager.Root Then
           pIndexes = "Root: " & Parent.Index(0).ToString()
         Else
           pIndexes = String.Format("{0}: {1}-{2}",
