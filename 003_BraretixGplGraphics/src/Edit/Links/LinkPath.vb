@@ -752,7 +752,7 @@ Namespace Edit.Links
             If Not Parent.HasChild(Direction) Then
               Logger.Debug("Error I'm not in the tree: Parent : {0}:Me {1}", Parent.ToString(), ToString())
             Else
-              If CType(Parent(Direction), Object) IsNot Me Then
+              If Parent(Direction) IsNot Me Then
                 Logger.Debug("Error I'm not in the tree: Parent : {0} - new me {1} : Me {2}", Parent.ToString(), Parent(Direction).ToString(), ToString())
               End If
             End If
@@ -1242,7 +1242,7 @@ Namespace Edit.Links
         Return True
       Else
         For side As Enums.Sides = Enums.Sides.Top To Enums.Sides.Bottom
-          If HasChild(side) AndAlso CType(Me.Child(side), Object) Is path Then
+          If HasChild(side) AndAlso Me.Child(side) Is path Then
             Return True
           End If
         Next
