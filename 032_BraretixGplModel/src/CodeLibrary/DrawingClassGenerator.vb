@@ -621,28 +621,28 @@ Public Class DrawingClassGenerator
 
         Dim propertyTypeList As List(Of LimitedPropertyInfo) = m_LimitedProperties(prop.ResourceType)
 
-        Dim property_Renamed As LimitedPropertyInfo = Nothing
+        Dim limitedProperty As LimitedPropertyInfo = Nothing
         For Each temp As LimitedPropertyInfo In propertyTypeList
             If temp.Index = prop.Index Then
-                property_Renamed = temp
+                limitedProperty = temp
                 Exit For
             End If
         Next
 
-        If property_Renamed Is Nothing Then
-            property_Renamed = New LimitedPropertyInfo()
-            property_Renamed.Index = prop.Index
-            property_Renamed.Type = prop.ResourceType
-            property_Renamed.Name = prop.ResourceType.Name
+        If limitedProperty Is Nothing Then
+            limitedProperty = New LimitedPropertyInfo()
+            limitedProperty.Index = prop.Index
+            limitedProperty.Type = prop.ResourceType
+            limitedProperty.Name = prop.ResourceType.Name
             If propertyTypeList.Count > 0 Then
-                property_Renamed.Name += propertyTypeList.Count.ToString()
+                limitedProperty.Name += propertyTypeList.Count.ToString()
             End If
-            property_Renamed.Name += "Index"
+            limitedProperty.Name += "Index"
 
-            propertyTypeList.Add(property_Renamed)
+            propertyTypeList.Add(limitedProperty)
         End If
 
-        Return property_Renamed
+        Return limitedProperty
     End Function
 
     ''' <summary>
