@@ -526,15 +526,15 @@ Public Class TagManager
 	''' </summary>
 	Public Sub OnTransformLinks(ByVal action As ObjectActionInfo, ByVal obj As Object)
 
-		Dim action1 As TagAction = GetSupportedActionsOnLinks(DirectCast(obj, Link()))
+		Dim supportedAction As TagAction = GetSupportedActionsOnLinks(DirectCast(obj, Link()))
 		Dim command As New CompositeCommand()
 		Dim document As IDrawingDocument = Nothing
 
-		If action1 = TagAction.AddHubAndTargets Then
+		If supportedAction = TagAction.AddHubAndTargets Then
 			document = CreateCommandsToAddHubAndTargetOnLinks(action, obj, command)
-		ElseIf action1 = TagAction.RemoveHubAndTargets Then
+		ElseIf supportedAction = TagAction.RemoveHubAndTargets Then
 			document = CreateCommandsToRemoveHubsOnLinks(action, obj, command)
-		ElseIf action1 = TagAction.RemoveTargets Then
+		ElseIf supportedAction = TagAction.RemoveTargets Then
 			document = CreateCommandsToRemoveTargetOnLinks(action, obj, command)
 		Else
 			' With no supported action, nothing is queued or recorded.
