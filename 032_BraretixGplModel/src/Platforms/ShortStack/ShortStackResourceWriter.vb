@@ -531,10 +531,10 @@ Namespace Platforms.ShortStack
             name = name.Replace(" ", "")
 
             'Take care of str.[ 1] 
-            For Each car As Char In {"."c, "["c}
+            For Each replacedChar As Char In {"."c, "["c}
                 ' This runs after spaces are removed, so "str.[1]" becomes "str__1]". Different
                 ' names such as "a.b" and "a_b" can end up identical.
-                name = name.Replace(car, "_")
+                name = name.Replace(replacedChar, "_")
             Next
 
             ' Trim strips "]" only at the ends, so "str__1]" becomes "str__1" while inner brackets
