@@ -1274,16 +1274,13 @@ NEXT_CROSSING_PATH:
             End Select
             Return False
         End Function
-        Private Function RemoveDualParellelPaths(ByVal item11 As LinkPath, ByVal item22 As LinkPath, ByVal dir1 As Sides, ByVal dir2 As Sides, ByVal distance As Integer) As Boolean
-            Dim item1 As LinkPath = item11
-            Dim item2 As LinkPath = item22
-
+        Private Function RemoveDualParellelPaths(ByVal item1 As LinkPath, ByVal item2 As LinkPath, ByVal dir1 As Sides, ByVal dir2 As Sides, ByVal distance As Integer) As Boolean
             If item1.HasChild(item1.Direction) OrElse item2.HasChild(item2.Direction) Then
                 Return False
             End If
 
-            Dim d1 As Integer = PointManager.DistancePoint(item11.GetStartIndexByDirection, item1.GetEndIndexByDirection)
-            Dim d2 As Integer = PointManager.DistancePoint(item22.GetStartIndexByDirection, item2.GetEndIndexByDirection)
+            Dim d1 As Integer = PointManager.DistancePoint(item1.GetStartIndexByDirection, item1.GetEndIndexByDirection)
+            Dim d2 As Integer = PointManager.DistancePoint(item2.GetStartIndexByDirection, item2.GetEndIndexByDirection)
             If Not item1.HasChild(dir1) OrElse Not item2.HasChild(dir2) OrElse d1 = d2 Then
                 Return False
             End If
