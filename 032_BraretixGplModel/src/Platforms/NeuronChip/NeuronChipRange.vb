@@ -9,7 +9,7 @@ Namespace Platforms.NeuronChip
         Private m_ScaleA As Double
         Private m_ScaleB As Double
         Private m_ScaleC As Double
-        ' BUILD5495 : converted to Double !
+        ' The raw limits are held as Double.
         Private m_MinValueRaw As Double
         Private m_MaxValueRaw As Double
 
