@@ -30,8 +30,8 @@ Namespace Shapes
             ' equal ones.
             Dim max As Long = Math.Max(startIndex, endIndex)
             For i = max To Math.Min(startIndex, endIndex) Step -1
-                Dim s1 As Integer = Tool.CompareShapesOnLeftTop(Item(i), x)
-                If s1 <> Tool.GreaterThan Then
+                Dim comparison As Integer = Tool.CompareShapesOnLeftTop(Item(i), x)
+                If comparison <> Tool.GreaterThan Then
                     Return i + 1
                 End If
             Next
@@ -76,10 +76,10 @@ Namespace Shapes
             Dim max As Long = Count - 1
             Dim cnt As Long = Count \ 2
             While min - max >= 5
-                Dim s1 As Integer = Tool.CompareShapesOnLeftTop(Item(cnt), x)
-                If s1 = Tool.LessThan Then
+                Dim comparison As Integer = Tool.CompareShapesOnLeftTop(Item(cnt), x)
+                If comparison = Tool.LessThan Then
                     max = cnt
-                ElseIf s1 = Tool.GreaterThan Then
+                ElseIf comparison = Tool.GreaterThan Then
                     min = cnt
                 Else
                     Return cnt
@@ -97,11 +97,11 @@ Namespace Shapes
             Dim avg As Long = Count \ 2
             While max - min > 3
                 Dim p As Point = Item(avg).Location
-                Dim s1 As Integer = p.X + p.Y
+                Dim locationKey As Integer = p.X + p.Y
                 ' CInt throws OverflowException for a key outside the Integer range.
-                If s1 < CInt(key) Then
+                If locationKey < CInt(key) Then
                     min = avg
-                ElseIf s1 > CInt(key) Then
+                ElseIf locationKey > CInt(key) Then
                     max = avg
                 Else
                     Return avg
