@@ -49,40 +49,40 @@ Partial Public Class RegionManager
 
   Public Function GetRegionCollection() As RegionCollection
     Dim items As New RegionCollection(False)
-    Dim temp1 As New RegionCollection(False)
-    Dim temp2 As New RegionCollection(False)
+    Dim newPieces As New RegionCollection(False)
+    Dim splitRegions As New RegionCollection(False)
     Dim removed As New RegionCollection(False)
     items.Add(New RegionRectangle(Me.GetInitialRectangle(), Me.m_GlobalManager))
 
     For Each r As Rectangle In Me.m_GlobalManager.GetMinimumRectangleCollection()
-      ' items is not changed inside this loop. New pieces and split regions are gathered in temp1
-      ' and temp2 and applied afterwards, because a collection must not change while it is
-      ' enumerated.
+      ' items is not changed inside this loop. New pieces and split regions are gathered in
+      ' newPieces and splitRegions and applied afterwards, because a collection must not change
+      ' while it is enumerated.
       For Each item As RegionRectangle In items
         Dim result As RegionRectangle() = Me.SplitBy(item, r)
         If result IsNot Nothing Then
 
-          For Each temp As Sides In System.Enum.GetValues(GetType(Sides))
-            If Not result(temp).IsEmpty Then
-              temp1.Add(result(temp))
+          For Each side As Sides In System.Enum.GetValues(GetType(Sides))
+            If Not result(side).IsEmpty Then
+              newPieces.Add(result(side))
             Else
               ' Empty pieces and split regions are kept for disposal at the end.
-              removed.Add(result(temp))
+              removed.Add(result(side))
             End If
           Next
-          temp2.Add(item)
+          splitRegions.Add(item)
           removed.Add(item)
         End If
       Next
 
-      For Each item As RegionRectangle In temp1
+      For Each item As RegionRectangle In newPieces
         items.Add(item)
       Next
-      temp1.Clear()
-      For Each item As RegionRectangle In temp2
+      newPieces.Clear()
+      For Each item As RegionRectangle In splitRegions
         items.Remove(item)
       Next
-      temp2.Clear()
+      splitRegions.Clear()
     Next
     Me.DisposeRemovedList(removed)
     ' Merging runs only after every block has been cut, and the regions it replaces are disposed.
@@ -191,12 +191,12 @@ Partial Public Class RegionManager
   ''' width of 8 becomes (92,42,56,46).
   ''' </summary>
   Public Function GetTouchedRegionCollection(ByVal shape As Shape, ByVal list As RegionCollection) As RegionCollection
-    Dim temp As Integer = Me.m_GlobalManager.Size(Sizes.Intersection).Width
+    Dim intersectionWidth As Integer = Me.m_GlobalManager.Size(Sizes.Intersection).Width
     Dim rect As Rectangle = shape.GetBoundsForLink()
-    rect.X -= temp
-    rect.Y -= temp
-    rect.Width += 2 * temp
-    rect.Height += 2 * temp
+    rect.X -= intersectionWidth
+    rect.Y -= intersectionWidth
+    rect.Width += 2 * intersectionWidth
+    rect.Height += 2 * intersectionWidth
     Dim items As New RegionCollection(False)
     For Each item As RegionRectangle In list
       If item.IntersectWith(rect) Then
