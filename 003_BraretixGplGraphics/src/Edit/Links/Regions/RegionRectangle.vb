@@ -612,7 +612,7 @@ Namespace Edit.Links.Regions
                 ' 5 probes upward with (10,15,30,40).
                 rIntersections.Y = rIntersections.Y - value
 
-                For Each rg As RegionRectangle In m_Regions(0)
+                For Each rg As RegionRectangle In m_Regions(Sides.Top)
                     If rg.IntersectWith(rIntersections) Then
                         r.AddRegion(Sides.Top, rg)
                         rg.AddRegion(Sides.Bottom, r)
@@ -620,7 +620,7 @@ Namespace Edit.Links.Regions
                 Next
                 rIntersections.Y = rIntersections.Y + value
                 rIntersections.X = rIntersections.X - value
-                For Each rg As RegionRectangle In m_Regions(1)
+                For Each rg As RegionRectangle In m_Regions(Sides.Left)
                     If rg.IntersectWith(rIntersections) Then
                         r.AddRegion(Sides.Left, rg)
                         rg.AddRegion(Sides.Right, r)
@@ -629,7 +629,7 @@ Namespace Edit.Links.Regions
                 rIntersections.X = rIntersections.X + value
                 rIntersections.Width = rIntersections.Width + value
 
-                For Each rg As RegionRectangle In m_Regions(2)
+                For Each rg As RegionRectangle In m_Regions(Sides.Right)
                     If rg.IntersectWith(rIntersections) Then
                         r.AddRegion(Sides.Right, rg)
                         rg.AddRegion(Sides.Left, r)
@@ -637,7 +637,7 @@ Namespace Edit.Links.Regions
                 Next
                 rIntersections.Width = rIntersections.Width - value
                 rIntersections.Height = rIntersections.Height + value
-                For Each rg As RegionRectangle In m_Regions(3)
+                For Each rg As RegionRectangle In m_Regions(Sides.Bottom)
 
                     If rg.IntersectWith(rIntersections) Then
                         r.AddRegion(Sides.Bottom, rg)
@@ -690,7 +690,7 @@ Namespace Edit.Links.Regions
                 Dim valueDimension = m_GlobalManager.Size(Sizes.Intersection).Width
                 Dim rIntersections As Rectangle = value
                 rIntersections.Y = rIntersections.Y - valueDimension
-                For Each rg As RegionRectangle In m_Regions(0)
+                For Each rg As RegionRectangle In m_Regions(Sides.Top)
                     If rg.IntersectWith(rIntersections) Then
                         r.AddRegion(Sides.Top, rg)
                         rg.AddRegion(Sides.Bottom, r)
@@ -698,7 +698,7 @@ Namespace Edit.Links.Regions
                 Next
                 rIntersections.Y = rIntersections.Y + valueDimension
                 rIntersections.X = rIntersections.X - valueDimension
-                For Each rg As RegionRectangle In m_Regions(1)
+                For Each rg As RegionRectangle In m_Regions(Sides.Left)
                     If rg.IntersectWith(rIntersections) Then
                         r.AddRegion(Sides.Left, rg)
                         rg.AddRegion(Sides.Right, r)
@@ -706,7 +706,7 @@ Namespace Edit.Links.Regions
                 Next
                 rIntersections.X = rIntersections.X + valueDimension
                 rIntersections.Height = rIntersections.Height + valueDimension
-                For Each rg As RegionRectangle In m_Regions(3)
+                For Each rg As RegionRectangle In m_Regions(Sides.Bottom)
                     If rg.IntersectWith(rIntersections) Then
                         r.AddRegion(Sides.Bottom, rg)
                         rg.AddRegion(Sides.Top, r)
@@ -714,7 +714,7 @@ Namespace Edit.Links.Regions
                 Next
                 rIntersections.Height = rIntersections.Height - valueDimension
                 rIntersections.Width = rIntersections.Width + valueDimension
-                For Each rg As RegionRectangle In Me.m_Regions(2)
+                For Each rg As RegionRectangle In Me.m_Regions(Sides.Right)
                     If rg.IntersectWith(rIntersections) Then
                         r.AddRegion(Sides.Right, rg)
                         rg.AddRegion(Sides.Left, r)
@@ -732,7 +732,7 @@ Namespace Edit.Links.Regions
                 Dim temp = m_GlobalManager.Size(Sizes.Intersection).Width
                 Dim rIntersections As Rectangle = value
                 rIntersections.Y = rIntersections.Y - temp
-                For Each rg As RegionRectangle In m_Regions(0)
+                For Each rg As RegionRectangle In m_Regions(Sides.Top)
                     If rg.IntersectWith(rIntersections) Then
                         r.AddRegion(Sides.Top, rg)
                         rg.AddRegion(Sides.Bottom, r)
@@ -740,7 +740,7 @@ Namespace Edit.Links.Regions
                 Next
                 rIntersections.Y = rIntersections.Y + temp
                 rIntersections.Width = rIntersections.Width + temp
-                For Each rg As RegionRectangle In m_Regions(2)
+                For Each rg As RegionRectangle In m_Regions(Sides.Right)
                     If rg.IntersectWith(rIntersections) Then
                         r.AddRegion(Sides.Right, rg)
                         rg.AddRegion(Sides.Left, r)
@@ -749,7 +749,7 @@ Namespace Edit.Links.Regions
                 rIntersections.Width = rIntersections.Width - temp
                 rIntersections.Height = rIntersections.Height + temp
 
-                For Each rg As RegionRectangle In m_Regions(3)
+                For Each rg As RegionRectangle In m_Regions(Sides.Bottom)
 
 
                     If rg.IntersectWith(rIntersections) Then
@@ -761,7 +761,7 @@ Namespace Edit.Links.Regions
 
                 rIntersections.Height = rIntersections.Height - temp
                 rIntersections.X = rIntersections.X - temp
-                For Each rg As RegionRectangle In Me.m_Regions(1)
+                For Each rg As RegionRectangle In Me.m_Regions(Sides.Left)
                     If rg.IntersectWith(rIntersections) Then
                         r.AddRegion(Sides.Left, rg)
                         rg.AddRegion(Sides.Right, r)
@@ -777,7 +777,7 @@ Namespace Edit.Links.Regions
                 Dim temp = m_GlobalManager.Size(Sizes.Intersection).Width
                 Dim rIntersections As Rectangle = value
                 rIntersections.X = rIntersections.X - temp
-                For Each rg As RegionRectangle In m_Regions(1)
+                For Each rg As RegionRectangle In m_Regions(Sides.Left)
                     If rg.IntersectWith(rIntersections) Then
                         r.AddRegion(Sides.Left, rg)
                         rg.AddRegion(Sides.Right, r)
@@ -786,7 +786,7 @@ Namespace Edit.Links.Regions
                 rIntersections.X = rIntersections.X + temp
                 rIntersections.Width = rIntersections.Width + temp
 
-                For Each rg As RegionRectangle In m_Regions(2)
+                For Each rg As RegionRectangle In m_Regions(Sides.Right)
                     If rg.IntersectWith(rIntersections) Then
                         r.AddRegion(Sides.Right, rg)
                         rg.AddRegion(Sides.Left, r)
@@ -794,7 +794,7 @@ Namespace Edit.Links.Regions
                 Next
                 rIntersections.Width = rIntersections.Width - temp
                 rIntersections.Height = rIntersections.Height + temp
-                For Each rg As RegionRectangle In m_Regions(3)
+                For Each rg As RegionRectangle In m_Regions(Sides.Bottom)
                     If rg.IntersectWith(rIntersections) Then
                         r.AddRegion(Sides.Bottom, rg)
                         rg.AddRegion(Sides.Top, r)
@@ -802,7 +802,7 @@ Namespace Edit.Links.Regions
                 Next
                 rIntersections.Height = rIntersections.Height - temp
                 rIntersections.Y = rIntersections.Y - temp
-                For Each rg As RegionRectangle In m_Regions(0)
+                For Each rg As RegionRectangle In m_Regions(Sides.Top)
                     If rg.IntersectWith(rIntersections) Then
                         r.AddRegion(Sides.Top, rg)
                         rg.AddRegion(Sides.Bottom, r)
