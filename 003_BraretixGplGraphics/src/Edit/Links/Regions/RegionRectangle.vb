@@ -210,9 +210,9 @@ Namespace Edit.Links.Regions
             Set(ByVal value As Integer)
                 ' The event fires only on a real change and carries both the old and new length.
                 If m_PathLength <> value Then
-                    Dim temp As Integer = m_PathLength
+                    Dim oldLength As Integer = m_PathLength
                     m_PathLength = value
-                    RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs(Me, "PathLength", temp, value))
+                    RaiseEvent PropertyChanged(Me, New PropertyChangedEventArgs(Me, "PathLength", oldLength, value))
                 End If
             End Set
         End Property
@@ -729,25 +729,25 @@ Namespace Edit.Links.Regions
 
 
             If Not r.IsEmpty Then
-                Dim temp = m_GlobalManager.Size(Sizes.Intersection).Width
+                Dim intersectionWidth = m_GlobalManager.Size(Sizes.Intersection).Width
                 Dim rIntersections As Rectangle = value
-                rIntersections.Y = rIntersections.Y - temp
+                rIntersections.Y = rIntersections.Y - intersectionWidth
                 For Each rg As RegionRectangle In m_Regions(Sides.Top)
                     If rg.IntersectWith(rIntersections) Then
                         r.AddRegion(Sides.Top, rg)
                         rg.AddRegion(Sides.Bottom, r)
                     End If
                 Next
-                rIntersections.Y = rIntersections.Y + temp
-                rIntersections.Width = rIntersections.Width + temp
+                rIntersections.Y = rIntersections.Y + intersectionWidth
+                rIntersections.Width = rIntersections.Width + intersectionWidth
                 For Each rg As RegionRectangle In m_Regions(Sides.Right)
                     If rg.IntersectWith(rIntersections) Then
                         r.AddRegion(Sides.Right, rg)
                         rg.AddRegion(Sides.Left, r)
                     End If
                 Next
-                rIntersections.Width = rIntersections.Width - temp
-                rIntersections.Height = rIntersections.Height + temp
+                rIntersections.Width = rIntersections.Width - intersectionWidth
+                rIntersections.Height = rIntersections.Height + intersectionWidth
 
                 For Each rg As RegionRectangle In m_Regions(Sides.Bottom)
 
@@ -759,8 +759,8 @@ Namespace Edit.Links.Regions
                     End If
                 Next
 
-                rIntersections.Height = rIntersections.Height - temp
-                rIntersections.X = rIntersections.X - temp
+                rIntersections.Height = rIntersections.Height - intersectionWidth
+                rIntersections.X = rIntersections.X - intersectionWidth
                 For Each rg As RegionRectangle In Me.m_Regions(Sides.Left)
                     If rg.IntersectWith(rIntersections) Then
                         r.AddRegion(Sides.Left, rg)
@@ -774,17 +774,17 @@ Namespace Edit.Links.Regions
         Private Function AddBottomRegion(ByVal value As Rectangle) As RegionRectangle
             Dim r As New RegionRectangle(value, m_GlobalManager)
             If Not r.IsEmpty Then
-                Dim temp = m_GlobalManager.Size(Sizes.Intersection).Width
+                Dim intersectionWidth = m_GlobalManager.Size(Sizes.Intersection).Width
                 Dim rIntersections As Rectangle = value
-                rIntersections.X = rIntersections.X - temp
+                rIntersections.X = rIntersections.X - intersectionWidth
                 For Each rg As RegionRectangle In m_Regions(Sides.Left)
                     If rg.IntersectWith(rIntersections) Then
                         r.AddRegion(Sides.Left, rg)
                         rg.AddRegion(Sides.Right, r)
                     End If
                 Next
-                rIntersections.X = rIntersections.X + temp
-                rIntersections.Width = rIntersections.Width + temp
+                rIntersections.X = rIntersections.X + intersectionWidth
+                rIntersections.Width = rIntersections.Width + intersectionWidth
 
                 For Each rg As RegionRectangle In m_Regions(Sides.Right)
                     If rg.IntersectWith(rIntersections) Then
@@ -792,16 +792,16 @@ Namespace Edit.Links.Regions
                         rg.AddRegion(Sides.Left, r)
                     End If
                 Next
-                rIntersections.Width = rIntersections.Width - temp
-                rIntersections.Height = rIntersections.Height + temp
+                rIntersections.Width = rIntersections.Width - intersectionWidth
+                rIntersections.Height = rIntersections.Height + intersectionWidth
                 For Each rg As RegionRectangle In m_Regions(Sides.Bottom)
                     If rg.IntersectWith(rIntersections) Then
                         r.AddRegion(Sides.Bottom, rg)
                         rg.AddRegion(Sides.Top, r)
                     End If
                 Next
-                rIntersections.Height = rIntersections.Height - temp
-                rIntersections.Y = rIntersections.Y - temp
+                rIntersections.Height = rIntersections.Height - intersectionWidth
+                rIntersections.Y = rIntersections.Y - intersectionWidth
                 For Each rg As RegionRectangle In m_Regions(Sides.Top)
                     If rg.IntersectWith(rIntersections) Then
                         r.AddRegion(Sides.Top, rg)
