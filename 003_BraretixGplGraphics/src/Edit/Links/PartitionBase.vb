@@ -42,13 +42,13 @@ Namespace Edit.Links
 		End Property
 
 		Public Overridable Function DistributeCoupling(ByVal value As Integer) As Integer
-			Dim tmp = DistributionNumber
+			Dim previousNumber = DistributionNumber
 			' Clamped to Items.Count so the count never exceeds the number of items. With 5 items,
 			' a count of 3 and value 4, the count becomes 5, not 7.
 			DistributionNumber = Math.Min(Items.Count, DistributionNumber + value)
 			' Returns the number of couplings actually taken, 2 in that example, which can be less
 			' than value.
-			Return DistributionNumber - tmp
+			Return DistributionNumber - previousNumber
 		End Function
 #Region " IBoundsAware "
 
