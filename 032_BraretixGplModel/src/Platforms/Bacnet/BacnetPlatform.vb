@@ -268,7 +268,7 @@ Namespace Platforms.Bacnet
 
             If component IsNot Nothing Then
                 ' Iterate over the requirements and compare in a case-insensitive way
-                For Each deviceRequirement As String In CType(component, RequirementsComponent).Requirements
+                For Each deviceRequirement As String In component.Requirements
                     If String.Equals(deviceRequirement, requirementName, System.StringComparison.InvariantCultureIgnoreCase) Then
                         Return True
                     End If
