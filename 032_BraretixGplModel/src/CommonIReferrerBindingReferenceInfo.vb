@@ -37,7 +37,7 @@ Public Class CommonIReferrerBindingReferenceInfo
         ' Resource, nothing is rewritten.
         If (Referenceable Is Resource) Then
             For Each ctx In m_Contexts
-                m_ResourceReferrer.ChangeResourceReference(ctx, CType(Me.Resource, Configuration.ResourceUsageInfo))
+                m_ResourceReferrer.ChangeResourceReference(ctx, Me.Resource)
             Next
         End If
     End Sub
