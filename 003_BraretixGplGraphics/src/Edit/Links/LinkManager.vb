@@ -350,7 +350,7 @@ Namespace Edit.Links
             Dim currentTime As Int64 = 0
             Dim timeTotal As Int64 = timeStart
             Dim sortdic As New SortedDictionary(Of Int32, OutputPort)
-            Dim list2 As New List(Of OutputPort)
+            Dim routedPorts As New List(Of OutputPort)
 
             m_GlobalManager.Fields.CheckedKey.Clear()
 
@@ -415,8 +415,8 @@ Namespace Edit.Links
                 outputport.Manager.CreateTree()
                 fields.SetAvailability(outputport, outputPort.OccupiedValue)
                 ' Each newly routed port is compared with every port routed before it.
-                flag = flag Or ExchangeCrossingLinks(outputport, list2)
-                list2.Add(outputport)
+                flag = flag Or ExchangeCrossingLinks(outputport, routedPorts)
+                routedPorts.Add(outputport)
             Next
 
             If Logger.IsDebugEnabled Then
@@ -430,19 +430,19 @@ Namespace Edit.Links
             ' port. The loop ends when a full pass changes nothing.
             If (flag <> 0) Then
                 Dim k = 0
-                Dim list3 As New List(Of OutputPort)
+                Dim visitedPorts As New List(Of OutputPort)
 
                 Do While flag = True AndAlso k < 50
                     flag = False
-                    For Each item In list2
-                        flag = flag Or ExchangeCrossingLinks(item, list3)
-                        ' list3 holds the ports visited so far, newest first. It is not cleared
-                        ' between passes and is trimmed to list2's size by dropping its oldest
-                        ' entry.
-                        list3.Insert(0, item)
+                    For Each item In routedPorts
+                        flag = flag Or ExchangeCrossingLinks(item, visitedPorts)
+                        ' visitedPorts holds the ports visited so far, newest first. It is not
+                        ' cleared between passes and is trimmed to routedPorts' size by dropping
+                        ' its oldest entry.
+                        visitedPorts.Insert(0, item)
 
-                        If list3.Count > list2.Count Then
-                            list3.RemoveAt(list3.Count - 1)
+                        If visitedPorts.Count > routedPorts.Count Then
+                            visitedPorts.RemoveAt(visitedPorts.Count - 1)
                         End If
 
                         If flag <> 0 Then
