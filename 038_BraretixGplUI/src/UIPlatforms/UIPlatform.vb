@@ -685,8 +685,7 @@ Namespace UIPlatforms
         End Sub
 
         Protected Overridable Function OnQueryCopyLimitedResource(ByVal action As ObjectActionInfo, ByVal obj As Object) As Boolean
-            Dim bRet = TypeOf obj Is ILimitedResource AndAlso DirectCast(obj, ILimitedResource).IndexProperty.Resource IsNot Nothing
-            Return bRet
+            Return TypeOf obj Is ILimitedResource AndAlso DirectCast(obj, ILimitedResource).IndexProperty.Resource IsNot Nothing
         End Function
 
         Private Sub OnTransformConnections(ByVal action As ObjectActionInfo, ByVal obj As Object)
