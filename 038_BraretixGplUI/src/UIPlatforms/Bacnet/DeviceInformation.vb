@@ -177,8 +177,7 @@ Public Class DeviceInformation
     ''' </summary>
     Private Function GetProductRevision() As Integer?
         Try
-            Dim revision = Model.Platforms.Bacnet.ProductRevisionHelper.ReadDeviceProductRevision(Me.m_Platform.Device)
-            Return revision
+            Return Model.Platforms.Bacnet.ProductRevisionHelper.ReadDeviceProductRevision(Me.m_Platform.Device)
 
         Catch ex As Exception
             Return Nothing
