@@ -399,8 +399,7 @@ Namespace UIPlatforms.Common
             If String.IsNullOrEmpty(groupname) Then
                 Return parent
             End If
-            Dim moduleset As ObjectActionInfo = AddSubmenu(parent, New ShapeActionInfo(groupname, Nothing, Nothing, String.Empty, 400, Nothing))
-            Return moduleset
+            Return AddSubmenu(parent, New ShapeActionInfo(groupname, Nothing, Nothing, String.Empty, 400, Nothing))
         End Function
 
         ''' <summary>
