@@ -107,8 +107,7 @@ Namespace UIPlatforms.Common
         Public Function CanManageResourceRelations(resourceType As Type) As [Boolean]
             ' Types without the attribute cannot manage relations. Only the first attribute
             ' instance is read, and base types are not searched.
-            Dim attributes = If(resourceType.IsDefined(GetType(ResourceConfiguratorEligibilityAttribute), False), CType(resourceType.GetCustomAttributes(GetType(ResourceConfiguratorEligibilityAttribute), False)(0), ResourceConfiguratorEligibilityAttribute).ManageRelations, False)
-            Return attributes
+            Return If(resourceType.IsDefined(GetType(ResourceConfiguratorEligibilityAttribute), False), CType(resourceType.GetCustomAttributes(GetType(ResourceConfiguratorEligibilityAttribute), False)(0), ResourceConfiguratorEligibilityAttribute).ManageRelations, False)
         End Function
 
         ''' <summary>
@@ -130,8 +129,7 @@ Namespace UIPlatforms.Common
         Public Function IsDynamicResource(resourceType As Type) As [Boolean]
             ' A type is dynamic only when bit 64 of its DefaultResourceModeAttribute mode is set.
             ' Types without the attribute are never dynamic.
-            Dim result = If(resourceType.IsDefined(GetType(Braretix.Gpl.Model.Configuration.DefaultResourceModeAttribute), False), (CInt(CType(resourceType.GetCustomAttributes(GetType(Braretix.Gpl.Model.Configuration.DefaultResourceModeAttribute), False)(0), Braretix.Gpl.Model.Configuration.DefaultResourceModeAttribute).Mode) And 64) = 64, False)
-            Return result
+            Return If(resourceType.IsDefined(GetType(Braretix.Gpl.Model.Configuration.DefaultResourceModeAttribute), False), (CInt(CType(resourceType.GetCustomAttributes(GetType(Braretix.Gpl.Model.Configuration.DefaultResourceModeAttribute), False)(0), Braretix.Gpl.Model.Configuration.DefaultResourceModeAttribute).Mode) And 64) = 64, False)
         End Function
 
         ''' <summary>
