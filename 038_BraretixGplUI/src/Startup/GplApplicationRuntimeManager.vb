@@ -46,8 +46,7 @@ Namespace Startup
                     ' Boolean.Parse accepts only "True" or "False", ignoring case and surrounding
                     ' white space. Any other value, including Nothing, throws and is read as
                     ' False.
-                    Dim boolResult As Boolean = Boolean.Parse(Gpl.Info.Odm.OdmInfo.SupportsDirectConnection)
-                    Return boolResult
+                    Return Boolean.Parse(Gpl.Info.Odm.OdmInfo.SupportsDirectConnection)
 
                 Catch
                     Return False
@@ -98,8 +97,7 @@ Namespace Startup
                 Try
                     ' Same parsing rule as SupportsDirectConnection. An unparsable value hides the
                     ' splash screen.
-                    Dim boolResult As Boolean = Boolean.Parse(Gpl.Info.Odm.OdmInfo.ShowSplashScreen)
-                    Return boolResult
+                    Return Boolean.Parse(Gpl.Info.Odm.OdmInfo.ShowSplashScreen)
                 Catch
                     Return False
                 End Try
