@@ -88,8 +88,7 @@ Public Class ExternalPointGenerator
             For i As Integer = 0 To m_PointsToDuplicate.Count - 1
 
                 ' The steps add up per copy, so copy n gets the original value plus n times the
-                ' step. For example, DeviceID 100 with step 5 and 3 copies gives 101... no: it
-                ' gives 105, 110 and 115.
+                ' step. For example, DeviceID 100 with step 5 and 3 copies gives 105, 110 and 115.
                 DeviceIncrementSteps(i) = CInt(DeviceIncrementSteps(i) + nudDeviceIncrementStep.Value)
                 ' This step still applies when its group is hidden, and the designer leaves it at
                 ' 0.
