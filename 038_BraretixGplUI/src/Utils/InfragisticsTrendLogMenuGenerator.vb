@@ -890,7 +890,7 @@ Namespace Utils
                     Case GetType(SeriesLineStyle).Name.Equals(metdataTag)
                         keyToFind = String.Format("&{0}", value.LineStyle.ToString())
                     Case GetType(SeriesLineWeight).Name.Equals(metdataTag)
-                        ' Thickness 11 and above maps to Darker_6, for example 14 gives Darker_6.
+                        ' Thickness 11 and above maps to MorePoint, for example 14 gives MorePoint.
                         ' Lower thicknesses are cast straight to the enum, so the enum's numeric
                         ' values must line up with thickness numbers.
                         Dim thickeness As SeriesLineWeight = CInt(IIf(value.Thickness >= 11, SeriesLineWeight.MorePoint, value.Thickness))
