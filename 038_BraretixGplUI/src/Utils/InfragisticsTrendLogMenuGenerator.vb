@@ -893,7 +893,7 @@ Namespace Utils
                         ' Thickness 11 and above maps to MorePoint, for example 14 gives MorePoint.
                         ' Lower thicknesses are cast straight to the enum, so the enum's numeric
                         ' values must line up with thickness numbers.
-                        Dim thickeness As SeriesLineWeight = CInt(IIf(value.Thickness >= 11, SeriesLineWeight.MorePoint, value.Thickness))
+                        Dim thickeness As SeriesLineWeight = CInt(IIf(value.Thickness >= SeriesLineWeight.MorePoint, SeriesLineWeight.MorePoint, value.Thickness))
                         keyToFind = String.Format("&{0}", thickeness.ToString())
                     Case GetType(LiveColorSet).Name.Equals(metdataTag)
                         ' Color.Name is the member name only for named colours. Any name that is
