@@ -880,7 +880,7 @@ Namespace Utils
             ' CStr of a Nothing Tag gives an empty string, so menus without a Tag skip the
             ' checked-item search.
             If Not String.IsNullOrEmpty(CStr(menu.SharedProps.Tag)) Then
-                Dim metdataTag As String = CType(menu.SharedProps.Tag, Object).ToString()
+                Dim metdataTag As String = menu.SharedProps.Tag.ToString()
                 Dim keyToFind As String = String.Empty
                 Select Case True
                     Case GetType(SeriesLinePattern).Name.Equals(metdataTag)
@@ -934,7 +934,7 @@ Namespace Utils
 
             If Not String.IsNullOrEmpty(CStr(menu.SharedProps.Tag)) Then
 
-                Dim metdataTag As String = CType(menu.SharedProps.Tag, Object).ToString()
+                Dim metdataTag As String = menu.SharedProps.Tag.ToString()
                 Dim keyToFind As String = String.Empty
                 Select Case True
                     Case GetType(LiveColorSet).Name.Equals(metdataTag)
