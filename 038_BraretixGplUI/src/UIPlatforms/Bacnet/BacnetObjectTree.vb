@@ -127,7 +127,7 @@ Namespace UIPlatforms.Bacnet
                     Case EnumerationMode.Binary, EnumerationMode.MultiValue
                         Using enumerationEditor As BacnetEnumerationEditorHelper = New BacnetEnumerationEditorHelper(CType(TreeManager, DisplayableResourceManager).Application, DirectCast(Resource, IEnumerationResource), CType(Container, BacnetResourceViewModel), New Global.Braretix.Network.Win.EnumPropertyEditor() With {
                                                .ObjectQuery = "EnumID",
-                                               .ObjectToBind = CType(CType(Container, BacnetResourceViewModel).ModelResource, Object)
+                                               .ObjectToBind = CType(Container, BacnetResourceViewModel).ModelResource
                                                }, New Global.Braretix.Network.Win.EnumPropertyEditor(), New System.Windows.Forms.LinkLabel)
                             ' Binary mode is used only for BinaryOrMultiState. Plain MultiState
                             ' runs the editor with binary mode off.
