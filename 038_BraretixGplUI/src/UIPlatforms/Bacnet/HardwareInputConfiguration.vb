@@ -1123,15 +1123,15 @@ Public Class HardwareInputConfiguration
 
 #Region "Properties"
     ''' <summary>
-    ''' Narrows the base resource to a hardware input. A base resource of any other type makes these
-    ''' casts throw.
+    ''' Narrows the base resource to a hardware input. A base resource of any other type makes the
+    ''' getter's cast throw.
     ''' </summary>
     Public Shadows Property Resource() As BacnetHardwareInputResource
         Get
             Return CType(MyBase.Resource, BacnetHardwareInputResource)
         End Get
         Set(ByVal value As BacnetHardwareInputResource)
-            MyBase.Resource = CType(value, BacnetHardwareInputResource)
+            MyBase.Resource = value
         End Set
     End Property
 #End Region
