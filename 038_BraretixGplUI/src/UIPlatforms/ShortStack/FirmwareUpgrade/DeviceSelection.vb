@@ -110,7 +110,7 @@ Public Class DeviceSelection
         For Each dtTemplate As DeviceTemplate In Braretix.Gpl.Model.Platforms.ShortStack.ShortStackDeviceTemplateManager.Instance.DeviceTemplates
             If Not dtTemplate.IsDefault Then
                 Dim li As Infragistics.Win.UltraWinToolbars.ListToolItem = DirectCast(utmSelectToolbar.Tools("ListToolDevice"), Infragistics.Win.UltraWinToolbars.ListTool).ListToolItems.Add(dtTemplate.ModelName, dtTemplate.ModelName)
-                DirectCast(li, Infragistics.Win.UltraWinToolbars.ListToolItem).Tag = dtTemplate
+                li.Tag = dtTemplate
             End If
         Next
 
