@@ -254,7 +254,7 @@ Namespace UIPlatforms.Common
             SetEditorRange(editor, prop, measurementSystem)
             ' For unit id 95 no units are shown at all. Every other unit is shown but cannot be
             ' changed by the user.
-            If prop.UnitId = 95 Then
+            If prop.UnitId = EngineeringUnits.NoUnits Then
                 editor.UnitsDisplayMode = UnitsDisplayMode.Hidden
             Else
                 editor.UnitsChangeable = False
