@@ -291,8 +291,8 @@ Namespace UIPlatforms.Common
                     End If
                 End If
 
-                editor.MinimumValue = (CDbl(minValue))
-                editor.MaximumValue = (CDbl(maxValue))
+                editor.MinimumValue = minValue
+                editor.MaximumValue = maxValue
                 ' Rechecks the editor's current value against the bounds just set.
                 editor.PerformValidation()
             End If
