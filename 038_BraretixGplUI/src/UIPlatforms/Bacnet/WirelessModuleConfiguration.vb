@@ -708,7 +708,7 @@ Public Class WirelessModuleConfiguration
         Me.SetEditorRange(nprdrPropertyEditor, prop)
         ' Only UnitId 95 lets the user change units in the editing control. Every other unit is
         ' fixed.
-        If prop.UnitId = 95 Then
+        If prop.UnitId = Braretix.Network.Data.Units.EngineeringUnits.NoUnits Then
             nprdrPropertyEditor.UnitsDisplayMode = UnitsDisplayMode.ShortName
         Else
             nprdrPropertyEditor.UnitsChangeable = False
