@@ -337,7 +337,7 @@ Public Class Selection
             m_OptionCheckBoxes.Clear()
             ' The vertical offset for stacking checkboxes. For example, with a height of 17 the
             ' checkboxes get tops of 8, 25 and 42.
-            Dim x = 8
+            Dim checkBoxTop = 8
             For Each param In m_Wizard.GetData(Of WizardData).SynchronizationParameters
 
                 Dim cb As New CheckBox
@@ -345,7 +345,7 @@ Public Class Selection
                 cb.AutoSize = True
                 cb.TextAlign = ContentAlignment.MiddleLeft
                 cb.Left = 16
-                cb.Top = x
+                cb.Top = checkBoxTop
                 ' Value must be convertible to Boolean, or CBool throws.
                 cb.Checked = CBool(param.Value)
                 cb.Enabled = param.Effective
@@ -359,7 +359,7 @@ Public Class Selection
                 ' written back to the parameter.
                 AddHandler cb.CheckedChanged, AddressOf OnParameterCheckBoxCheckedChanged
 
-                x = x + cb.Height   'increase the offset
+                checkBoxTop = checkBoxTop + cb.Height   'increase the offset
                 pnlOptions.Controls.Add(cb)
                 m_OptionCheckBoxes.Add(cb)
             Next
