@@ -52,7 +52,7 @@ Namespace UIPlatforms.ResourceViewers
             End If
 
             Dim result As Boolean
-            Dim test As Double
+            Dim numericValue As Double
 
             ' Null reads as False. Boolean text is tried first; failing that, any non-zero number
             ' is True. For example "1" and "2.5" give True, and "0" gives False. Anything else
@@ -61,8 +61,8 @@ Namespace UIPlatforms.ResourceViewers
                 result = False
             ElseIf (Boolean.TryParse(CStr(o), result)) Then
                 'nothing else to do
-            ElseIf NumberTools.TryParseDouble(o.ToString, test) Then
-                result = (test <> 0)
+            ElseIf NumberTools.TryParseDouble(o.ToString, numericValue) Then
+                result = (numericValue <> 0)
             Else
                 result = False
             End If
