@@ -101,9 +101,9 @@ Namespace UIPlatforms.ResourceViewers
             If value Is Nothing Then
                 CType(o, ObjectProperty).Value = False
             Else
-                Dim temp As Boolean = False
-                Boolean.TryParse(value.ToString, temp)
-                CType(o, ObjectProperty).Value = temp
+                Dim parsedValue As Boolean = False
+                Boolean.TryParse(value.ToString, parsedValue)
+                CType(o, ObjectProperty).Value = parsedValue
             End If
         End Sub
 
