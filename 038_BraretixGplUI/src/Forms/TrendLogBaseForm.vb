@@ -762,8 +762,8 @@ Public MustInherit Class TrendLogBaseForm
                 End If
                 ' Trim also strips a leading or trailing ';' or space that belongs to a point's
                 ' own text.
-                Dim temp As String = result.Trim(";"c, " "c)
-                Me.UltraStatusBar1.Panels("Message").Text = temp & If(String.IsNullOrEmpty(temp), "", ".")
+                Dim pointsText As String = result.Trim(";"c, " "c)
+                Me.UltraStatusBar1.Panels("Message").Text = pointsText & If(String.IsNullOrEmpty(pointsText), "", ".")
         End Select
     End Sub
 
