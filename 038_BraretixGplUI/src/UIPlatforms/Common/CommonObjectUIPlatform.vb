@@ -456,12 +456,12 @@ Namespace UIPlatforms.Common
             ' stored value is the one handed to the dialog.
             Dim resource As InternalVariableResource = DirectCast(info.Resources(0), InternalVariableResource)
             ' Nothing on a Single is 0; the value only matters once GetData returns True.
-            Dim umlValue As Single = Nothing
+            Dim enteredValue As Single = Nothing
             Dim data As Byte()
-            If Braretix.Win.Forms.InputDialog.GetData(Of Single)("Enter Value", "Value:", umlValue, resource.Value.Value, True) Then
+            If Braretix.Win.Forms.InputDialog.GetData(Of Single)("Enter Value", "Value:", enteredValue, resource.Value.Value, True) Then
                 ' Converted once, so every selected variable receives the same bytes and the same
                 ' value.
-                data = BinaryConverter.GetBytes(umlValue)
+                data = BinaryConverter.GetBytes(enteredValue)
                 For Each _resource As InternalVariableResource In info.Resources
                     resource = _resource
                     ' The frame is 11 bytes, indices 0 to 10. Byte 0 stays zero, the index goes in
@@ -476,7 +476,7 @@ Namespace UIPlatforms.Common
                     ' saved. If a write throws, that variable and the ones after it keep their old
                     ' stored value.
                     WriteInternalVariable(rawData)
-                    resource.Value.Value = umlValue
+                    resource.Value.Value = enteredValue
                     resource.Value.Save()
                 Next
             End If
