@@ -407,9 +407,7 @@ Namespace UIPlatforms.Common.Configuration.ObjectTree
     End Sub
 
     Protected Overrides Function InternalGetImage() As Image
-      Dim img As Image = Me.Resource.GetImage()
-
-      Return img
+      Return Me.Resource.GetImage()
     End Function
 
     Public Overrides Sub Dispose()
