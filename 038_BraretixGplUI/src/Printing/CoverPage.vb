@@ -149,10 +149,10 @@ Namespace Printing
                 ' becomes 650 x 65.
                 Dim ratio As Double = m_Image.Width / m_Image.Height
                 Dim scaledImage As Image
-                If CInt(200 * ratio) <= imageWidth Then
-                    scaledImage = New Bitmap(m_Image, CInt(200 * ratio), imageHeight)
+                If CInt(imageHeight * ratio) <= imageWidth Then
+                    scaledImage = New Bitmap(m_Image, CInt(imageHeight * ratio), imageHeight)
                 Else
-                    scaledImage = New Bitmap(m_Image, imageWidth, CInt(650 / ratio))
+                    scaledImage = New Bitmap(m_Image, imageWidth, CInt(imageWidth / ratio))
                 End If
                 ' Centred horizontally, 5 units below the top edge.
                 Dim location As New Point(CInt(printableBounds.Left + ((printableBounds.Width - scaledImage.Width) / 2)), printableBounds.Top + 5)
