@@ -20,7 +20,7 @@ Namespace UIPlatforms.Common.Configuration
 
         Private m_Application As GplApplication
         Private m_SelectableModuleTypes As List(Of LightAndSunblindModuleInfo)
-        Private m_ModuleId As Integer = -1
+        Private m_ModuleId As Integer = NoneModuleId
         Private m_AllowNone As Boolean = True
         ''' <summary>
         ''' Set while the combo and ModuleId update each other, so neither change feeds back into
