@@ -142,10 +142,10 @@ Public NotInheritable Class FileExtensionsManager
         ' Both sides are lower-cased with the current culture, so ".A" matches ".a". Otherwise
         ' the text must match an entry exactly, dot included, and extension must not be
         ' Nothing.
-        Dim texts = extension.ToLower
+        Dim lowerExtension = extension.ToLower
 
         For Each value In extensions
-            If value.ToLower = texts Then
+            If value.ToLower = lowerExtension Then
                 ' The first match wins, so duplicate entries change nothing.
                 Return True
             End If
