@@ -131,7 +131,7 @@ Public Class PortsConfiguration
                 ' Names are written only for exported ports of a customizable block, the same rule
                 ' BeforeLabelEdit uses to allow editing.
                 If (TypeOf port Is ExportedPort AndAlso port.Block.UserCustomizable) Then
-                    CType(port, ExportedPort).Name = CStr(item.Text)
+                    CType(port, ExportedPort).Name = item.Text
                 End If
                 ' Object.Equals treats two Nothing values as equal, so an unchanged or still-empty
                 ' format is not written back.
@@ -148,7 +148,7 @@ Public Class PortsConfiguration
                 Dim item As ListViewItem = portList(indexItem)
                 port = CType(item.Tag, IPort)
                 If (TypeOf port Is ExportedPort AndAlso port.Block.UserCustomizable) Then
-                    CType(port, ExportedPort).Name = CStr(item.Text)
+                    CType(port, ExportedPort).Name = item.Text
                 End If
                 port.Visible = item.Checked
                 ' We must force VerifyCustomEnumerationInProject to be called before port.Format is defined because when changing the 
