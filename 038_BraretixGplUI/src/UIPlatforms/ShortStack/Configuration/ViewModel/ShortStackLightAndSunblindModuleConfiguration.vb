@@ -43,7 +43,7 @@ Namespace UIPlatforms.ShortStack.Configuration.ViewModel
             'Limitation # 1:  only 1 output resource per Light And Sunblind Module is allowed.
             'Such output resource is automatically created when the App "Primary Light And Sunblind Module" is created
             'This validation is required to let the user know that he is doing something wrong
-            Dim macAddressEditor As PropertyEditor = ObjectBindingHelper.FindPropertyEditorControl(DirectCast(Me, Control),
+            Dim macAddressEditor As PropertyEditor = ObjectBindingHelper.FindPropertyEditorControl(Me,
                                                                                              Resource.Number)
             ' This editor is the one bound to Resource.Number, so the MAC address usage error is
             ' shown on that field. Without the editor, no error is shown.
@@ -63,7 +63,7 @@ Namespace UIPlatforms.ShortStack.Configuration.ViewModel
 
             'Limitation # 2: on Module base can have only one ouput resource of the same type
             'This validation is required to let the user know that he is doing something wrong
-            macAddressEditor = ObjectBindingHelper.FindPropertyEditorControl(DirectCast(Me, Control),
+            macAddressEditor = ObjectBindingHelper.FindPropertyEditorControl(Me,
                                                                                              Resource.ModuleIdentifier)
             If (Nothing IsNot macAddressEditor) Then
                 macAddressEditor.CustomError = String.Empty
