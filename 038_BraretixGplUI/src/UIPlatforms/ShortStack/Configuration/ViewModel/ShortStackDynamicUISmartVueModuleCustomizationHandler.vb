@@ -55,7 +55,7 @@ Namespace UIPlatforms.ShortStack.Configuration.ViewModel
         Private Sub OnEvaluateChildErrors(ByVal sender As Object, ByVal e As EventArgs)
             For Each resourceViewModel As ShortStackSmartVueModuleResourceViewModel In m_RegisteredResourceViewModels
 
-                Dim macAddressEditor As PropertyEditor = ObjectBindingHelper.FindPropertyEditorControl(DirectCast(DynamicUIControl, Control),
+                Dim macAddressEditor As PropertyEditor = ObjectBindingHelper.FindPropertyEditorControl(DynamicUIControl,
                                                                                                        resourceViewModel.MacAddress)
                 ' A view model whose editor is not found on the control is skipped, and no error
                 ' is set for it.
