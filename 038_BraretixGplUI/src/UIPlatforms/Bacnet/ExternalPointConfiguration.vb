@@ -56,7 +56,7 @@ Public Class ExternalPointConfiguration
         Dim ext As BacnetExternalPointResource = DirectCast(Me.Resource, BacnetExternalPointResource)
 
         ' The service must suit the mode: Read is only valid for a reader, so a writer holding
-        ' Read becomes WriteWithPriority. The Automatic branch below runs only when that
+        ' Read becomes WriteProperty. The Automatic branch below runs only when that
         ' correction was not applied.
         If ext.NetworkPointMode.Value <> ExternalPointMode.Reader _
             AndAlso DirectCast(Me.Resource, BacnetExternalPointResource).AccessType.Value = ExternalPointAccessType.ReadProperty Then
