@@ -897,7 +897,7 @@ Namespace Utils
                         keyToFind = String.Format("&{0}", thickeness.ToString())
                     Case GetType(LiveColorSet).Name.Equals(metdataTag)
                         ' Color.Name is the member name only for named colours. Any name that is
-                        ' not a LiveColorSet member selects the Undefined_Other button instead.
+                        ' not a LiveColorSet member selects the Customize button instead.
                         keyToFind = value.Color.Name
                         If Not Manager.IsEnumMemberName(Of LiveColorSet)(keyToFind) Then
                             keyToFind = String.Format("&{0}", LiveColorSet.Customize.ToString())
