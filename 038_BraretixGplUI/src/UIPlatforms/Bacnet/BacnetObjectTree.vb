@@ -129,7 +129,7 @@ Namespace UIPlatforms.Bacnet
                                                .ObjectQuery = "EnumID",
                                                .ObjectToBind = CType(Container, BacnetResourceViewModel).ModelResource
                                                }, New Global.Braretix.Network.Win.EnumPropertyEditor(), New System.Windows.Forms.LinkLabel)
-                            ' Binary mode is used only for BinaryOrMultiState. Plain MultiState
+                            ' Binary mode is used only for the Binary enumeration mode. MultiValue
                             ' runs the editor with binary mode off.
                             enumerationEditor.BinaryMode = CType(Container, IEnumerationEditable).EnumerationMode() = EnumerationMode.Binary
                             enumerationEditor.Run()
