@@ -158,7 +158,7 @@ Public Class ExternalPointConfiguration
             bacService = m_SelectedDatabaseDevice.GetService(Of IBacnetService)
         End If
 
-        ' The object list is only read when the device service state is NotInitialized. In any
+        ' The object list is only read when the device service state is Initializing. In any
         ' other state only the path is shown.
         If m_SelectedDatabaseDevice Is Nothing = False AndAlso bacService.State = DeviceStatus.Initializing Then
             Me.txtDevicePath.Text = m_SelectedDatabaseDevice.Path
