@@ -143,7 +143,7 @@ Namespace UIPlatforms.ResourceViewers.Bacnet
     Private Function OnGetHardwareIODefaultValue(ByVal resourceWrapper As ResourceWrapper) As Object
 
       Dim defaultValueString As String = String.Empty
-      ' NaN stays in place when the signal type is Not_Configured, so an unconfigured output or
+      ' NaN stays in place for an Unassigned output or a Disconnected input, so such an output or
       ' input is displayed as the formatted or plain text of NaN rather than a number.
       Dim defaultValue As Single = Single.NaN
 
