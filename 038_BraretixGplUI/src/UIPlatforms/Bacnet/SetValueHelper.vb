@@ -12,7 +12,7 @@ Namespace UIPlatforms.Bacnet
     Public Class SetValueHelper
 
         ''' <summary>
-        ''' Plain set uses the FreeCommand priority and lets the form decide OutOfService.
+        ''' Plain set uses the Available16 priority and lets the form decide OutOfService.
         ''' </summary>
         Public Shared Function SetValue(application As GplApplication, resource As BacnetResource) As Boolean
             If TypeOf resource Is BacnetObjectResource Then
