@@ -171,7 +171,7 @@ Public Class HardwareOutputConfiguration
 
     Private Sub DisplayInterfaceForDigital()
         ' The HOA threshold editors appear only for plain Digital on a platform with HOA support.
-        ' DigitalInverted uses the same layout without them.
+        ' Pulse uses the same layout without them.
         If Resource.Properties("SignalType").Value = OutputSignalType.Digital AndAlso CType(Me.Resource, ResourceUsageInfo).DevicePlatform.SupportsRequirement("HOA") Then
             Me.peMinimum.ProgrammerVisible = True
             Me.peMinimum.PropertyName = "HOA OFF threshold:"
