@@ -268,7 +268,7 @@ Public Class HardwareIOsViewer
 
 	Protected Overrides Function IsCustomButtonVisible(button As CustomButtonInfo) As Boolean
 		' DeleteFloating needs the first selected wrapper to be exactly
-		' ShortStackHardwareOutputResource, not a subclass, with signal BinaryFloating. Every
+		' ShortStackHardwareOutputResource, not a subclass, with signal Floating. Every
 		' other button is always visible.
 		Select Case button.ButtonKey
 			Case "DeleteFloating"
