@@ -91,7 +91,7 @@ Partial Public Class HardwareOutputConfiguration
     ''' </summary>
     Private Sub OnAddingSignalType(sender As Object, e As AddingEnumMemberEventArgs)
         Dim cat As Double = e.Item.NumericValue
-        ' A type is refused when its feature bit is absent, since the AND is 0. At_10_U is always
+        ' A type is refused when its feature bit is absent, since the AND is 0. Floating is always
         ' refused, whatever the features. Values not listed here, such as Unassigned, are always
         ' offered.
         Select Case cat
@@ -138,8 +138,8 @@ Partial Public Class HardwareOutputConfiguration
         Me.flpSettings.ProgrammerVisible = signalType <> OutputSignalType.Unassigned
 
         Select Case signalType
-            ' Binary and BacnetTable share the digital layout. Case Else covers Unassigned and any
-            ' other value, including At_10_U.
+            ' Digital and Pulse share the digital layout. Case Else covers Unassigned and any
+            ' other value, including Floating.
             Case OutputSignalType.Digital, OutputSignalType.Pulse
                 DisplayInterfaceForDigital()
             Case OutputSignalType.PulseWidthModulation
@@ -155,7 +155,7 @@ Partial Public Class HardwareOutputConfiguration
         LayoutLogic.ResumeLayout(tabConfiguration)
     End Sub
     ''' <summary>
-    ''' The min and max editors become HOA thresholds in the 0 to 12 V range only for Binary on a
+    ''' The min and max editors become HOA thresholds in the 0 to 12 V range only for Digital on a
     ''' platform with the "HOA" requirement. The other analog layouts set their labels back to
     ''' "Minimum:" and "Maximum:".
     ''' </summary>
