@@ -222,7 +222,7 @@ Namespace UIPlatforms.ResourceViewers.Bacnet
       Select Case button.ButtonKey
         Case "DeleteFloating"
           ' Only the first selected row decides visibility. Delete is offered only when that row
-          ' is a hardware output configured as Capacity_Floating_Output.
+          ' is a hardware output configured as Floating.
           If MyBase.SelectedRows.Count > 0 AndAlso MyBase.SelectedResourceWrappers(0).ResourceType Is GetType(BacnetHardwareOutputResource) Then
             Return DirectCast(MyBase.SelectedResourceWrappers(0).Resource, BacnetHardwareOutputResource).SignalType.Value = OutputSignalType.Floating
           Else
