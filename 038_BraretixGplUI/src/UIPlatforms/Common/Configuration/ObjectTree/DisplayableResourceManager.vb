@@ -553,7 +553,7 @@ Namespace UIPlatforms.Common.Configuration.ObjectTree
 				Dim keepUsedResources As Boolean = False
 				Dim keepVariableGroupBindings As Boolean = False
 
-				' The used-resource check only counts users of type ConfigurableResourceComponent.
+				' The used-resource check only counts users of type Block.
 				If objectsToDelete.OfType(Of DisplayableResource)().Any(Function(resource As DisplayableResource) DirectCast(resource.Resource, ResourceUsageInfo).GetUsers(Of Block)(True).Count > 0) Then
 					If Application.DebugActive Then
 						Dim usedResourceMessage = "Can't delete resources that are used in the project while debugging is active."
