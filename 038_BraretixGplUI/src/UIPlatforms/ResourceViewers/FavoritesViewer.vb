@@ -1313,7 +1313,7 @@ Namespace UIPlatforms.ResourceViewers
 
       If canDropFavorites = True Then
 
-        ' For favorites a group node accepts only InsideNode, meaning append to that group. A
+        ' For favorites a group node accepts only OnNode, meaning append to that group. A
         ' favorite node splits at half its height into above and below.
         m_DrawFilter.EdgeSensitivity = If(isGroupNode = True, 0, e.Node.Bounds.Height / 2)
         e.StatesAllowed = If(isGroupNode = True, Utils.DropLinePosition.OnNode, Utils.DropLinePosition.AboveNode Or Utils.DropLinePosition.BelowNode)
