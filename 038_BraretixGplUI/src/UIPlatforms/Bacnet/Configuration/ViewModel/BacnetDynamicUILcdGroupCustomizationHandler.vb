@@ -205,7 +205,7 @@ Namespace UIPlatforms.Bacnet.Configuration.ViewModel
         ''' Occurs when a user is added to a <see cref="LcdScreenResource"/>.
         ''' </summary>
         ''' <param name="sender">The sender of the event.</param>
-        ''' <param name="e">The <see cref="PowerListEventArgs(Of LcdScreenUserInfo)"/>.</param>
+        ''' <param name="e">The <see cref="PowerListEventArgs(Of CommonLcdScreenUserInfo)"/>.</param>
         Private Sub OnUserAdded(ByVal sender As Object, ByVal e As PowerListEventArgs(Of CommonLcdScreenUserInfo))
             Dim users As ObjectPropertyContainerCollection(Of CommonLcdScreenUserInfo) = CType(sender, ObjectPropertyContainerCollection(Of CommonLcdScreenUserInfo))
             ' The group tools change only when the list stops being empty, so only a 0 to 1 change
@@ -218,7 +218,7 @@ Namespace UIPlatforms.Bacnet.Configuration.ViewModel
         ''' Occurs when a user is removed to a <see cref="LcdScreenResource"/>.
         ''' </summary>
         ''' <param name="sender">The sender of the event.</param>
-        ''' <param name="e">The <see cref="PowerListEventArgs(Of LcdScreenUserInfo)"/>.</param>
+        ''' <param name="e">The <see cref="PowerListEventArgs(Of CommonLcdScreenUserInfo)"/>.</param>
         Private Sub OnUserRemoved(ByVal sender As Object, ByVal e As PowerListEventArgs(Of CommonLcdScreenUserInfo))
             Dim users As ObjectPropertyContainerCollection(Of CommonLcdScreenUserInfo) = CType(sender, ObjectPropertyContainerCollection(Of CommonLcdScreenUserInfo))
             ' Likewise, only removing the last user (1 to 0) triggers a refresh.
