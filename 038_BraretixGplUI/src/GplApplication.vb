@@ -163,7 +163,7 @@ Partial Public Class GplApplication
     '''     Defines the GPL device platform is changed.
     ''' </summary>
     ''' <param name="sender">The object sending the event.</param>
-    ''' <param name="args">The <see cref="DevicePlatformChangedEventArgs" /> containing the event arguments.</param>
+    ''' <param name="args">The <see cref="EventArgs" /> containing the event arguments.</param>
     Public Delegate Sub DevicePlatformChangedEventHandler(sender As Object, args As EventArgs)
 
     ''' <summary>
