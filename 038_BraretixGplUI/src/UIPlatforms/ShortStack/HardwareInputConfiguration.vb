@@ -547,9 +547,9 @@ Public Class HardwareInputConfiguration
         Me.peThermistorType.ProgrammerVisible = False
 
         Me.peTransTableY1.MinimumValue = Single.MinValue
-        Me.peTransTableY1.MaximumValue = 3.4028234663852886E+38
+        Me.peTransTableY1.MaximumValue = Single.MaxValue
         Me.peTransTableY2.MinimumValue = Single.MinValue
-        Me.peTransTableY2.MaximumValue = 3.4028234663852886E+38
+        Me.peTransTableY2.MaximumValue = Single.MaxValue
 
         'Config GroupBox
         ' Hide groupboxes that do not contain visible child controls
@@ -625,9 +625,9 @@ Public Class HardwareInputConfiguration
         Me.peThermistorType.ProgrammerVisible = False
 
         Me.peTransTableY1.MinimumValue = Single.MinValue
-        Me.peTransTableY1.MaximumValue = 3.4028234663852886E+38
+        Me.peTransTableY1.MaximumValue = Single.MaxValue
         Me.peTransTableY2.MinimumValue = Single.MinValue
-        Me.peTransTableY2.MaximumValue = 3.4028234663852886E+38
+        Me.peTransTableY2.MaximumValue = Single.MaxValue
 
         ' Show groupboxes
         Me.gbSelection.ProgrammerVisible = True
@@ -679,9 +679,9 @@ Public Class HardwareInputConfiguration
         Me.peThermistorType.ProgrammerVisible = False
 
         Me.peTransTableY1.MinimumValue = Single.MinValue
-        Me.peTransTableY1.MaximumValue = 3.4028234663852886E+38
+        Me.peTransTableY1.MaximumValue = Single.MaxValue
         Me.peTransTableY2.MinimumValue = Single.MinValue
-        Me.peTransTableY2.MaximumValue = 3.4028234663852886E+38
+        Me.peTransTableY2.MaximumValue = Single.MaxValue
 
         'Config GroupBox
         Me.gbSelection.ProgrammerVisible = False
@@ -735,9 +735,9 @@ Public Class HardwareInputConfiguration
         Me.peThermistorType.ProgrammerVisible = False
 
         Me.peTransTableY1.MinimumValue = Single.MinValue
-        Me.peTransTableY1.MaximumValue = 3.4028234663852886E+38
+        Me.peTransTableY1.MaximumValue = Single.MaxValue
         Me.peTransTableY2.MinimumValue = Single.MinValue
-        Me.peTransTableY2.MaximumValue = 3.4028234663852886E+38
+        Me.peTransTableY2.MaximumValue = Single.MaxValue
 
         Me.peTransTableX2.MinimumValue = 0
         Me.peTransTableX2.MaximumValue = 350000
@@ -823,7 +823,7 @@ Public Class HardwareInputConfiguration
         Me.peTransTableY1.MinimumValue = Single.MinValue
         Me.peTransTableY1.MaximumValue = 0
         Me.peTransTableY2.MinimumValue = 0
-        Me.peTransTableY2.MaximumValue = 3.4028234663852886E+38
+        Me.peTransTableY2.MaximumValue = Single.MaxValue
 
         Me.peTransTableX2.MinimumValue = 0
         Me.peTransTableX2.MaximumValue = 350000
@@ -895,9 +895,9 @@ Public Class HardwareInputConfiguration
         Me.peThermistorType.ProgrammerVisible = True
 
         Me.peTransTableY1.MinimumValue = Single.MinValue
-        Me.peTransTableY1.MaximumValue = 3.4028234663852886E+38
+        Me.peTransTableY1.MaximumValue = Single.MaxValue
         Me.peTransTableY2.MinimumValue = Single.MinValue
-        Me.peTransTableY2.MaximumValue = 3.4028234663852886E+38
+        Me.peTransTableY2.MaximumValue = Single.MaxValue
 
         'Config GroupBox
         Me.gbSelection.ProgrammerVisible = True
@@ -971,9 +971,9 @@ Public Class HardwareInputConfiguration
         Me.peThermistorType.ProgrammerVisible = False
 
         Me.peTransTableY1.MinimumValue = Single.MinValue
-        Me.peTransTableY1.MaximumValue = 3.4028234663852886E+38
+        Me.peTransTableY1.MaximumValue = Single.MaxValue
         Me.peTransTableY2.MinimumValue = Single.MinValue
-        Me.peTransTableY2.MaximumValue = 3.4028234663852886E+38
+        Me.peTransTableY2.MaximumValue = Single.MaxValue
 
 
         Me.peTransTableX2.MinimumValue = 0
@@ -1037,9 +1037,9 @@ Public Class HardwareInputConfiguration
         Me.peThermistorType.ProgrammerVisible = False
 
         Me.peTransTableY1.MinimumValue = Single.MinValue
-        Me.peTransTableY1.MaximumValue = 3.4028234663852886E+38
+        Me.peTransTableY1.MaximumValue = Single.MaxValue
         Me.peTransTableY2.MinimumValue = Single.MinValue
-        Me.peTransTableY2.MaximumValue = 3.4028234663852886E+38
+        Me.peTransTableY2.MaximumValue = Single.MaxValue
 
         ' Config GroupBox
         Me.gbSelection.ProgrammerVisible = False
