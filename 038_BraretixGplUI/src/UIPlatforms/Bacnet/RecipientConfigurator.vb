@@ -215,18 +215,18 @@ Namespace UIPlatforms.Bacnet
 			' 0 is device, 1 is address, and 4 shows only the network number. Values not listed
 			' leave the controls as they were.
 			Select Case recipientType
-				Case 0
+				Case BacnetRecipientType.Device
 					uTabControlRecipient.SelectedTab = uTabPageDevice.Tab
 					uTabControlRecipient.Visible = True
-				Case 1
+				Case BacnetRecipientType.Address
 					uTabControlRecipient.SelectedTab = uTabPageAddress.Tab
 					uTabControlRecipient.Visible = True
 
 					epeAddressType.Visible = True
 					flpRecipientAddress.Visible = True
-				Case 2, 3 'Broadcast recipient type
+				Case BacnetRecipientType.LocalBroadcast, BacnetRecipientType.GlobalBroadcast 'Broadcast recipient type
 					uTabControlRecipient.Visible = False
-				Case 4
+				Case BacnetRecipientType.RemoteBroadcast
 					uTabControlRecipient.SelectedTab = uTabPageAddress.Tab
 					epeAddressType.Visible = False
 					flpRecipientAddress.Visible = False
