@@ -55,7 +55,7 @@ Public Class HardwareInputConfiguration
 
         ' Read before the enum editors fill their lists, because both AddingEnumMember filters
         ' test this mask. Until then it is 0, which would cancel every feature-gated member.
-        m_Features = CType(CType(CType(Resource.DevicePlatform, ShortStackPlatform).DeviceTemplate.GetComponent(GetType(HardwareInputComponent)), HardwareInputComponent).GetHardwareInputFeatures(Resource.Index), HardwareInputFeatures)
+        m_Features = CType(CType(Resource.DevicePlatform, ShortStackPlatform).DeviceTemplate.GetComponent(GetType(HardwareInputComponent)), HardwareInputComponent).GetHardwareInputFeatures(Resource.Index)
         'special labels
         Me.ogbIndividual.Text = Resource.LmoName + " - " + Me.Resource.OutputVariableName + " (Status)"
         Dim common As INetworkVariable = Me.Resource.GetCommonNetworkVariable()
