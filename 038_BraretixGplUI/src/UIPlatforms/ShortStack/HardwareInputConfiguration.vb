@@ -23,7 +23,7 @@ Public Class HardwareInputConfiguration
     ''' Zero means no features, so all feature-gated enum members are cancelled until Load fills
     ''' this.
     ''' </summary>
-    Private m_Features As HardwareInputFeatures = CType(0, HardwareInputFeatures)
+    Private m_Features As HardwareInputFeatures = HardwareInputFeatures.None
     ''' <summary>
     ''' Set by OnSignalInterpretationChanged; nothing here resets it, so one change in a session
     ''' triggers the type check on send.
