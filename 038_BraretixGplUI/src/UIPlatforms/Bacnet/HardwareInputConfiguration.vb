@@ -19,7 +19,7 @@ Public Class HardwareInputConfiguration
     ''' Zero means no feature flags are set. Until Load assigns the real features, the adding
     ''' handlers cancel every flagged member.
     ''' </summary>
-    Private m_Features As HardwareInputFeatures = 0
+    Private m_Features As HardwareInputFeatures = HardwareInputFeatures.None
     Private m_Loading As Boolean
     Private m_EnumHelper As BacnetEnumerationEditorHelper
 #End Region

@@ -15,7 +15,7 @@ Public Class HardwareOutputConfiguration
     ''' <summary>
     ''' Holds no feature bits until Load reads them for this output's index.
     ''' </summary>
-    Private m_Features As HardwareOutputFeatures = 0
+    Private m_Features As HardwareOutputFeatures = HardwareOutputFeatures.None
     Private m_EnumHelper As BacnetEnumerationEditorHelper
 
 #Region " Form Events "

@@ -25,7 +25,7 @@ Partial Public Class HardwareOutputConfiguration
     ''' Bit set of the signal types this output supports. It stays 0 until Load reads the device
     ''' template, and every feature-gated type is refused while it is 0.
     ''' </summary>
-    Private m_Features As HardwareOutputFeatures = 0
+    Private m_Features As HardwareOutputFeatures = HardwareOutputFeatures.None
 
     Private Sub HardwareOutputConfiguration_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         ' Setup HelpFile
