@@ -841,14 +841,14 @@ Public Class IPResourceConfigurationManager
 		CreateMultipleSelectionObject = MyBase.CreateMultipleSelectionObject(selectedObjects)
 
 		If selectedObjects.Count = 2 AndAlso TypeOf selectedObjects(0) Is DisplayableResource AndAlso TypeOf CType(selectedObjects(0), DisplayableResource).Resource Is BacnetIPHardwareOutputResource AndAlso TypeOf selectedObjects(1) Is DisplayableResource AndAlso TypeOf CType(selectedObjects(1), DisplayableResource).Resource Is BacnetIPHardwareOutputResource Then
-			Dim one As BacnetIPHardwareOutputResource = CType(CType(selectedObjects(0), DisplayableResource).Resource, BacnetIPHardwareOutputResource)
-			Dim two As BacnetIPHardwareOutputResource = CType(CType(selectedObjects(1), DisplayableResource).Resource, BacnetIPHardwareOutputResource)
-			Dim module1 As BacnetIPIOModuleResource = one.GetModuleResource()
+			Dim firstOutput As BacnetIPHardwareOutputResource = CType(CType(selectedObjects(0), DisplayableResource).Resource, BacnetIPHardwareOutputResource)
+			Dim secondOutput As BacnetIPHardwareOutputResource = CType(CType(selectedObjects(1), DisplayableResource).Resource, BacnetIPHardwareOutputResource)
+			Dim outputModule As BacnetIPIOModuleResource = firstOutput.GetModuleResource()
 
 			' Floating pair creation is offered only when both outputs belong to the same
 			' module instance, that module has room for a floating pair, and both outputs
 			' support floating without being floating already.
-			If module1 Is two.GetModuleResource() AndAlso module1.OutputAvailabilityForFloatingPair(False) AndAlso one.SupportsSignalType(BacnetIPOutputSignalType.Floating) AndAlso one.SignalType.Value <> BacnetIPOutputSignalType.Floating AndAlso two.SupportsSignalType(BacnetIPOutputSignalType.Floating) AndAlso two.SignalType.Value <> BacnetIPOutputSignalType.Floating Then
+			If outputModule Is secondOutput.GetModuleResource() AndAlso outputModule.OutputAvailabilityForFloatingPair(False) AndAlso firstOutput.SupportsSignalType(BacnetIPOutputSignalType.Floating) AndAlso firstOutput.SignalType.Value <> BacnetIPOutputSignalType.Floating AndAlso secondOutput.SupportsSignalType(BacnetIPOutputSignalType.Floating) AndAlso secondOutput.SignalType.Value <> BacnetIPOutputSignalType.Floating Then
 
 
 				Dim floatingPairAction As New DisplayableObjectAction("CreateFloatingPair", "Create Floating Pair", GetFloatingPairImage, AddressOf OnCreateFloatingPair) With {.BeginGroup = True}
@@ -963,24 +963,24 @@ Public Class IPResourceConfigurationManager
 		obj.SuspendUpdate()
 
 		Try
-			Dim one As BacnetIPHardwareOutputResource = CType(CType(obj.DisplayableObjects(0), DisplayableResource).Resource, BacnetIPHardwareOutputResource)
-			Dim two As BacnetIPHardwareOutputResource = CType(CType(obj.DisplayableObjects(1), DisplayableResource).Resource, BacnetIPHardwareOutputResource)
-			Dim module1 As BacnetIPIOModuleResource = one.GetModuleResource()
+			Dim firstOutput As BacnetIPHardwareOutputResource = CType(CType(obj.DisplayableObjects(0), DisplayableResource).Resource, BacnetIPHardwareOutputResource)
+			Dim secondOutput As BacnetIPHardwareOutputResource = CType(CType(obj.DisplayableObjects(1), DisplayableResource).Resource, BacnetIPHardwareOutputResource)
+			Dim outputModule As BacnetIPIOModuleResource = firstOutput.GetModuleResource()
 			' Checked again here because the module and signal types can change between
 			' building the selection actions and invoking them. Exit Sub still runs the
 			' Finally block, so updates always resume.
-			If Not one.SupportsSignalType(BacnetIPOutputSignalType.Floating) OrElse Not two.SupportsSignalType(BacnetIPOutputSignalType.Floating) Then
+			If Not firstOutput.SupportsSignalType(BacnetIPOutputSignalType.Floating) OrElse Not secondOutput.SupportsSignalType(BacnetIPOutputSignalType.Floating) Then
 				MessageBox.Show("The selected outputs don't support floating.", ApplicationInformation.ApplicationName, MessageBoxButtons.OK, MessageBoxIcon.Error)
 				Exit Sub
 			End If
 
-			Dim floating As BacnetIPFloatingOutputResource = module1.CreateFloatingOutputResource()
+			Dim floating As BacnetIPFloatingOutputResource = outputModule.CreateFloatingOutputResource()
 
 			' AndAlso short-circuits: the first output becomes the close output and the second
 			' the open output, and the second is only asked about if the first was accepted.
 			' If either association returns False, the new floating output is deleted. Any
 			' signal type the first output already had reset to 0 stays reset.
-			If Not (AssociateOutputToFloatingPair(one, floating.CloseOutput) AndAlso AssociateOutputToFloatingPair(two, floating.OpenOutput)) Then
+			If Not (AssociateOutputToFloatingPair(firstOutput, floating.CloseOutput) AndAlso AssociateOutputToFloatingPair(secondOutput, floating.OpenOutput)) Then
 				floating.Delete()
 			End If
 		Finally
