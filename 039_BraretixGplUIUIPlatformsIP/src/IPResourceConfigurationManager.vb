@@ -995,7 +995,7 @@ Public Class IPResourceConfigurationManager
 		' keeps the pair without this output, Cancel drops the pair.
 		If output.SignalType.Value = BacnetIPOutputSignalType.Floating Then
 			Return MessageBox.Show(String.Format("The output '{0}' is already member of a floating pair.{1}Do you want to create the floating pair without this output?", output.Name, Environment.NewLine), ApplicationInformation.ApplicationName, MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation) = DialogResult.Yes
-		ElseIf output.SignalType.Value = 0 Then
+		ElseIf output.SignalType.Value = BacnetIPOutputSignalType.Unassigned Then
 			floatingOutputProperty.Value = output.Index
 
 			Return True
@@ -1004,7 +1004,7 @@ Public Class IPResourceConfigurationManager
 			Dim result As DialogResult = MessageBox.Show(String.Format("The output '{0}' is configured in '{1}'.{2}Do you still want to use it in a floating pair?", output.Name, signalTypeDescription, Environment.NewLine), ApplicationInformation.ApplicationName, MessageBoxButtons.YesNoCancel, MessageBoxIcon.Question)
 
 			If result = DialogResult.Yes Then
-				output.SignalType.Value = 0
+				output.SignalType.Value = BacnetIPOutputSignalType.Unassigned
 				floatingOutputProperty.Value = output.Index
 			End If
 
