@@ -1281,9 +1281,9 @@ Public Class IPResourceConfigurationManager
 				' An exception from either Validate call escapes before any device is changed.
 				template.Validate()
 
-				Dim nfo As RemoteDeviceTemplateInfo = CType(template.Load(), RemoteDeviceTemplateInfo)
+				Dim templateInfo As RemoteDeviceTemplateInfo = CType(template.Load(), RemoteDeviceTemplateInfo)
 
-				nfo.Validate()
+				templateInfo.Validate()
 
 				Dim acceptSelection As Boolean = True
 				' The overwrite warning is shown once for the whole batch. Declining it leaves
@@ -1308,7 +1308,7 @@ Public Class IPResourceConfigurationManager
 				If acceptSelection Then
 					' Devices that are not ITemplatable are skipped without notice.
 					For Each loadedDevice As ITemplatable In devices.OfType(Of ITemplatable)()
-						loadedDevice.LoadTemplate(nfo)
+						loadedDevice.LoadTemplate(templateInfo)
 					Next loadedDevice
 				End If
 			End Sub
@@ -1468,17 +1468,17 @@ Public Class IPResourceConfigurationManager
 					Dim messageStart As String = $"{If(usingNotificationClasses.Count > 1, "Some", "The")}"
 					Dim sPlural As String = $"{If(usingNotificationClasses.Count > 1, "s", "")}"
 					Dim oneNotificationClass As String = $"{usingNotificationClasses(0).Name}"
-					Dim toli As String = $"{If(usingNotificationClasses.Count > 1, "...", "")}"
+					Dim moreNotificationClassesMark As String = $"{If(usingNotificationClasses.Count > 1, "...", "")}"
 					Dim areis As String = $"{If(usingNotificationClasses.Count > 1, "are", "is")}"
 					Dim oneAlarmClass As String = $"{CType(usingAlarms(0), AdvancedConfigurableResource).Name}"
-					Dim toli2 As String = $"{If(usingAlarms.Count > 1, "...", "")}"
+					Dim moreAlarmsMark As String = $"{If(usingAlarms.Count > 1, "...", "")}"
 					' The plural on "delete the object(s)" counts every selected notification
 					' class, while the other plurals count only those in use. For example, two
 					' selected with one in use gives "The object 'X' is referenced by 'A'"
 					' followed by "delete the objects".
 					Dim sPlural2 As String = $"{If(notificationClasses.Count > 1, "s", "")}"
 
-					If MessageBox.Show($"{messageStart} object{sPlural} '{oneNotificationClass}'{toli} {areis} referenced by '{oneAlarmClass}'{toli2}:{Environment.NewLine}{Environment.NewLine}     Click 'OK' to delete the object{sPlural2} and remove all the{Environment.NewLine}     references to the object{sPlural};{Environment.NewLine}{Environment.NewLine}     Click 'Cancel' to cancel the delete.", ApplicationInformation.ApplicationName, MessageBoxButtons.OKCancel, MessageBoxIcon.Warning) = DialogResult.OK Then
+					If MessageBox.Show($"{messageStart} object{sPlural} '{oneNotificationClass}'{moreNotificationClassesMark} {areis} referenced by '{oneAlarmClass}'{moreAlarmsMark}:{Environment.NewLine}{Environment.NewLine}     Click 'OK' to delete the object{sPlural2} and remove all the{Environment.NewLine}     references to the object{sPlural};{Environment.NewLine}{Environment.NewLine}     Click 'Cancel' to cancel the delete.", ApplicationInformation.ApplicationName, MessageBoxButtons.OKCancel, MessageBoxIcon.Warning) = DialogResult.OK Then
 						For Each usingAlarm As IBacnetIPAlarmProvider In usingAlarms
 							' -1 clears the reference. It is written only after the user
 							' accepts, and before the base delete runs.
