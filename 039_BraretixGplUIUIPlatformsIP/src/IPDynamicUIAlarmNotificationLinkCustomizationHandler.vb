@@ -181,10 +181,10 @@ Public Class IPDynamicUIAlarmNotificationLinkCustomizationHandler
         Dim newNumber As Integer = ResourceManager.GetFirstResourceIndex(GetType(BacnetIPNotificationClassResource), True)
 
         ' Create new resource
-        Dim rui = ResourceManager.Project.DevicePlatform.CreateResource(GetType(BacnetIPNotificationClassResource), newNumber)
+        Dim newResource = ResourceManager.Project.DevicePlatform.CreateResource(GetType(BacnetIPNotificationClassResource), newNumber)
 
         ' Add to project
-        ResourceManager.AddResourceInfo(rui)
+        ResourceManager.AddResourceInfo(newResource)
 
         ' Update valuesource for the property editor.
         editor.RefreshValue()

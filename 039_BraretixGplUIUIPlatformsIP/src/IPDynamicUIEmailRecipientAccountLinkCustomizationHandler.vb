@@ -178,10 +178,10 @@ Public Class IPDynamicUIEmailRecipientAccountLinkCustomizationHandler
         Dim newNumber As Integer = ResourceManager.GetFirstResourceIndex(GetType(IPEmailAccountResource), True)
 
         ' Create new resource
-        Dim rui = ResourceManager.Project.DevicePlatform.CreateResource(GetType(IPEmailAccountResource), newNumber)
+        Dim newResource = ResourceManager.Project.DevicePlatform.CreateResource(GetType(IPEmailAccountResource), newNumber)
 
         ' Add to project
-        ResourceManager.AddResourceInfo(rui)
+        ResourceManager.AddResourceInfo(newResource)
 
         ' Update valuesource for the property editor.
         editor.RefreshValue()
