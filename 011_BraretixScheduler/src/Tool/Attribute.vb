@@ -172,13 +172,13 @@ Namespace Tool
 
             Dim properties() As Reflection.PropertyInfo = typeValue.GetProperties(attributeFlags)
 
-            For Each property_Renamed As Reflection.PropertyInfo In properties
-                For Each attribute As Object In property_Renamed.GetCustomAttributes(False)
-                    Dim attr_renamed As LinkAttribute = TryCast(attribute, LinkAttribute)
-                    If attr_renamed IsNot Nothing Then
+            For Each propertyInfo As Reflection.PropertyInfo In properties
+                For Each attribute As Object In propertyInfo.GetCustomAttributes(False)
+                    Dim linkAttr As LinkAttribute = TryCast(attribute, LinkAttribute)
+                    If linkAttr IsNot Nothing Then
                         ' Keys must be unique across the type, because Dictionary.Add throws on a
                         ' duplicate.
-                        values.Add(attr_renamed.Key, New Couple(Of Reflection.PropertyInfo, LinkAttribute)(property_Renamed, attr_renamed))
+                        values.Add(linkAttr.Key, New Couple(Of Reflection.PropertyInfo, LinkAttribute)(propertyInfo, linkAttr))
                     End If
                 Next
             Next
@@ -191,13 +191,13 @@ Namespace Tool
 
             Dim properties() As Reflection.PropertyInfo = typeValue.GetProperties(attributeFlags)
 
-            For Each property_Renamed As Reflection.PropertyInfo In properties
-                For Each attribute As Object In property_Renamed.GetCustomAttributes(False)
-                    Dim attr_renamed As LinkAttribute = TryCast(attribute, LinkAttribute)
+            For Each propertyInfo As Reflection.PropertyInfo In properties
+                For Each attribute As Object In propertyInfo.GetCustomAttributes(False)
+                    Dim linkAttr As LinkAttribute = TryCast(attribute, LinkAttribute)
                     ' The first property with a matching key wins. The comparison is
                     ' case-sensitive.
-                    If attr_renamed IsNot Nothing AndAlso attr_renamed.Key.Equals(key) Then
-                        Return property_Renamed
+                    If linkAttr IsNot Nothing AndAlso linkAttr.Key.Equals(key) Then
+                        Return propertyInfo
                     End If
                 Next
             Next
@@ -230,9 +230,9 @@ Namespace Tool
 
         Public Shared Function GetTypeToolAttribute(ByVal value As System.Type) As ToolAttribute
             ' Inherited attributes are ignored, and the first one found is returned.
-            For Each attr_renamed As Object In value.GetCustomAttributes(GetType(ToolAttribute), False)
-                If TypeOf attr_renamed Is ToolAttribute Then
-                    Return attr_renamed
+            For Each attr As Object In value.GetCustomAttributes(GetType(ToolAttribute), False)
+                If TypeOf attr Is ToolAttribute Then
+                    Return attr
                 End If
             Next
             Return Nothing
