@@ -149,22 +149,22 @@ Namespace UI.Enums
         ''' </summary>
         Private Sub CreateToolWithAttribute(value As ToolAttribute, toolbar As UltraToolbar, mainMenuBar As UltraToolbar)
             Dim parentNodes As Dictionary(Of ToolIds, Drived.PopupMenuTool) = GetTypeMenuToolParent(value)
-            Dim smcm As Drived.PopupMenuTool = GetTypeMenuTool(value)
+            Dim typeMenuTool As Drived.PopupMenuTool = GetTypeMenuTool(value)
             Dim tool As ToolBase
-            Dim sortedAttritubues As SortedList(Of Double, ToolAttribute) = GetAttributes(value)
-            For Each attribute As ToolAttribute In sortedAttritubues.Values
-                tool = GetToolBase(attribute, smcm, toolbar, mainMenuBar)
+            Dim sortedAttributes As SortedList(Of Double, ToolAttribute) = GetAttributes(value)
+            For Each attribute As ToolAttribute In sortedAttributes.Values
+                tool = GetToolBase(attribute, typeMenuTool, toolbar, mainMenuBar)
             Next
             If Not IsNothing(parentNodes) Then
-                For Each parentSmcmId As ToolIds In parentNodes.Keys
-                    Dim menu As Drived.PopupMenuTool = parentNodes.Item(parentSmcmId)
-                    If Not menu.Tools.Exists(smcm.Key) Then
-                        tool = menu.Tools.AddTool(smcm.Key)
+                For Each parentMenuId As ToolIds In parentNodes.Keys
+                    Dim menu As Drived.PopupMenuTool = parentNodes.Item(parentMenuId)
+                    If Not menu.Tools.Exists(typeMenuTool.Key) Then
+                        tool = menu.Tools.AddTool(typeMenuTool.Key)
                     Else
-                        tool = menu.Tools(smcm.Key)
+                        tool = menu.Tools(typeMenuTool.Key)
                     End If
                     tool.InstanceProps.Caption = value.DisplayName
-                    tool.InstanceProps.IsFirstInGroup = value.IsFirstInGroup(parentSmcmId)
+                    tool.InstanceProps.IsFirstInGroup = value.IsFirstInGroup(parentMenuId)
                 Next
 
 
