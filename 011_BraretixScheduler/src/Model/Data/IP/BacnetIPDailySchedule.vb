@@ -106,34 +106,34 @@ Namespace Model.Data.IP
 
             ' Keys are zero-padded 24-hour "HH:mm:ss" strings, so the sorted string order is also
             ' chronological.
-            Dim resolvit As New SortedDictionary(Of String, TimeValue)
+            Dim valuesByTime As New SortedDictionary(Of String, TimeValue)
 
             For Each item In Me.DaySchedule
                 Dim bDaySchedule = CType(item, BacnetIPTimeValue)
 
-                Dim ddd = bDaySchedule.Time.ToSystemDate()
-                Dim str = ddd.ToString("HH:mm:ss")
+                Dim valueTime = bDaySchedule.Time.ToSystemDate()
+                Dim key = valueTime.ToString("HH:mm:ss")
 
                 ' An end at midnight is dropped and not written.
-                If bDaySchedule.EndOfPeriod AndAlso str = "00:00:00" Then
+                If bDaySchedule.EndOfPeriod AndAlso key = "00:00:00" Then
                     Continue For
                 End If
 
                 ' At most one entry is kept per time. An end never replaces an entry already
                 ' there, while a start replaces whatever is there. An end and a start both at
                 ' 08:00:00 write only the start.
-                If resolvit.ContainsKey(str) Then
+                If valuesByTime.ContainsKey(key) Then
                     If bDaySchedule.EndOfPeriod Then
                         Continue For
                     Else
-                        resolvit.Remove(str)
+                        valuesByTime.Remove(key)
                     End If
                 End If
 
-                resolvit.Add(str, bDaySchedule)
+                valuesByTime.Add(key, bDaySchedule)
             Next
 
-            For Each bDaySchedule As BacnetIPTimeValue In resolvit.Values
+            For Each bDaySchedule As BacnetIPTimeValue In valuesByTime.Values
                 result.DaySchedule.Add(bDaySchedule.GetBacnetObjectToWrite(type))
             Next
 

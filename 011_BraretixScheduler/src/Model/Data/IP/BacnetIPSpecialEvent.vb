@@ -86,7 +86,7 @@ Public Class BacnetIPSpecialEvent
 
         ' The "HH:mm:ss" keys are zero-padded 24-hour text, so they sort in time order. Hundredths
         ' are dropped, so times that differ only in hundredths share a key.
-        Dim temp As New SortedDictionary(Of String, TimeValue)
+        Dim valuesByTime As New SortedDictionary(Of String, TimeValue)
 
         For Each ipTimeValue As BacnetIPTimeValue In Me.ListOfTimeValues
             Dim hour As Date = ipTimeValue.Time.ToSystemDate()
@@ -95,7 +95,7 @@ Public Class BacnetIPSpecialEvent
             ' The value #00:00 would crush the resolution value
             If ipTimeValue.EndOfPeriod AndAlso key = "00:00:00" Then Continue For
 
-            If temp.ContainsKey(key) Then
+            If valuesByTime.ContainsKey(key) Then
 
                 ' The latest END-OF-PERIOD value is not taken into account,
                 ' unless it happens to be the FIRST (minimal) value.
@@ -103,12 +103,12 @@ Public Class BacnetIPSpecialEvent
 
                 ' In all other instances, the new value has to be kept, even
                 ' if the hour was found to be already in the dictionary.
-                temp.Remove(key)
+                valuesByTime.Remove(key)
             End If
 
-            temp.Add(key, ipTimeValue)
+            valuesByTime.Add(key, ipTimeValue)
         Next
-        For Each item As Network.Data.Bacnet.TimeValue In temp.Values
+        For Each item As Network.Data.Bacnet.TimeValue In valuesByTime.Values
             ' Every stored item must be a BacnetIPTimeValue, or the cast throws.
             returnValue.ListOfTimeValues.Add(CType(item, BacnetIPTimeValue).GetBacnetObjectToWrite(type))
         Next
