@@ -131,9 +131,9 @@ Namespace UI.Managers
             LayoutLogic.SuspendLayout(MonthView.Parent)
             Try
                 For Each month As MonthViewMulti.VisibleMonth In MonthView.VisibleMonths
-                    Dim xm = month.Month
-                    For i = 1 To xm.DaysInMonth
-                        Dim itemDat = New DateTime(xm.Year.YearNumber, xm.MonthNumber, i)
+                    Dim calendarMonth = month.Month
+                    For i = 1 To calendarMonth.DaysInMonth
+                        Dim itemDat = New DateTime(calendarMonth.Year.YearNumber, calendarMonth.MonthNumber, i)
                         Dim specialDay = MonthView.CalendarInfo.GetDay(itemDat, True)
                         If item.DataType = RecurringType.Reference Then
                             specialDay.Selected = Me.Application.PlatForm.IsDaySelected(specialDay, item.ReferenceIndex)

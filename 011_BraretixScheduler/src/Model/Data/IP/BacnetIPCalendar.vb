@@ -398,9 +398,9 @@ Public Class BacnetIPCalendar
     Private Sub WriteSpecialEventNamesXmlNodes(ByVal node As XmlNode, ByVal values As ObjectPropertyCollection(Of String))
         ' With no entries, no DateListName element is written.
         If values Is Nothing OrElse values.Count = 0 Then Return
-        Dim tmp2 As XmlElement = Tool.Text.AddXmlNode(node, "DateListName", Nothing)
+        Dim dateListNameNode As XmlElement = Tool.Text.AddXmlNode(node, "DateListName", Nothing)
         For Each value As String In values
-            Tool.Text.AddXmlNode(tmp2, "CharacterString", value)
+            Tool.Text.AddXmlNode(dateListNameNode, "CharacterString", value)
         Next
     End Sub
 #End Region
