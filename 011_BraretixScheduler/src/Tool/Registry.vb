@@ -11,18 +11,18 @@ Friend NotInheritable Class Registry
     ''' logged, not rethrown.
     ''' </summary>
     Public Shared Function GetData(path As String, valuename As String, defaultvalue As String) As String
-        Dim regsk As RegistryKey = Nothing
+        Dim key As RegistryKey = Nothing
         Dim result As String = defaultvalue
         Try
-            regsk = My.Computer.Registry.CurrentUser.OpenSubKey(path, False)
-            If regsk IsNot Nothing Then
+            key = My.Computer.Registry.CurrentUser.OpenSubKey(path, False)
+            If key IsNot Nothing Then
                 ' An existing key without this value yields Nothing, not defaultvalue.
-                result = CType(regsk.GetValue(valuename), String)
+                result = CType(key.GetValue(valuename), String)
             End If
         Catch ex As Exception
             Logger.Error("", ex)
         Finally
-            If regsk IsNot Nothing Then regsk.Close()
+            If key IsNot Nothing Then key.Close()
         End Try
         Return result
     End Function
@@ -32,10 +32,10 @@ Friend NotInheritable Class Registry
     ''' the caller.
     ''' </summary>
     Public Shared Sub SetData(path As String, valuename As String, value As String)
-        Dim regsk As RegistryKey = CType(My.Computer.Registry.CurrentUser.OpenSubKey(path, True), RegistryKey)
-        If regsk Is Nothing Then regsk = CType(My.Computer.Registry.CurrentUser.CreateSubKey(path), RegistryKey)
-        regsk.SetValue(valuename, value)
-        regsk.Close()
+        Dim key As RegistryKey = CType(My.Computer.Registry.CurrentUser.OpenSubKey(path, True), RegistryKey)
+        If key Is Nothing Then key = CType(My.Computer.Registry.CurrentUser.CreateSubKey(path), RegistryKey)
+        key.SetValue(valuename, value)
+        key.Close()
     End Sub
 End Class
 End Namespace
