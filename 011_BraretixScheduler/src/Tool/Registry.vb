@@ -32,8 +32,8 @@ Friend NotInheritable Class Registry
     ''' the caller.
     ''' </summary>
     Public Shared Sub SetData(path As String, valuename As String, value As String)
-        Dim key As RegistryKey = CType(My.Computer.Registry.CurrentUser.OpenSubKey(path, True), RegistryKey)
-        If key Is Nothing Then key = CType(My.Computer.Registry.CurrentUser.CreateSubKey(path), RegistryKey)
+        Dim key As RegistryKey = My.Computer.Registry.CurrentUser.OpenSubKey(path, True)
+        If key Is Nothing Then key = My.Computer.Registry.CurrentUser.CreateSubKey(path)
         key.SetValue(valuename, value)
         key.Close()
     End Sub
