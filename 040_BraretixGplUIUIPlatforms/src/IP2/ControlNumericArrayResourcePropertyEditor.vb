@@ -47,10 +47,10 @@ Namespace IP2
     selectedShape = DirectCast(context.Instance, Shape)
    End If
 
-   Dim property1 As IntegerProperty = DirectCast(selectedShape.Properties(m_PropertyName), IntegerProperty)
+   Dim editedProperty As IntegerProperty = DirectCast(selectedShape.Properties(m_PropertyName), IntegerProperty)
 
    Dim resourceEditor As New GridViewControlNumericArrayResourceEditor(m_Application)
-   Dim selectedID As Integer = resourceEditor.EditValue(m_Application, provider, property1)
+   Dim selectedID As Integer = resourceEditor.EditValue(m_Application, provider, editedProperty)
    ' Disposed right after use; a new grid is created for each edit.
    DirectCast(resourceEditor, IDisposable).Dispose()
 
