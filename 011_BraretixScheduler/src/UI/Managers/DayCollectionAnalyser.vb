@@ -523,19 +523,19 @@ Namespace UI.Managers
             Select Case WeekDaysInMonth.Count
                 Case 0 : Return String.Empty
                 Case 1
-                    Dim list1 As Couple(Of Integer, List(Of DayOfWeekEnum)) = GetWeekDaysInMonth(0)
-                    Select Case list1.ItemB.Count
-                        Case 1 : desc = String.Format("The {0}s in {1}", list1.ItemB(0).ToString, GetMonthName(list1.ItemA))
+                    Dim firstMonth As Couple(Of Integer, List(Of DayOfWeekEnum)) = GetWeekDaysInMonth(0)
+                    Select Case firstMonth.ItemB.Count
+                        Case 1 : desc = String.Format("The {0}s in {1}", firstMonth.ItemB(0).ToString, GetMonthName(firstMonth.ItemA))
                         Case Else
                             desc = String.Format("The {0}s, {1}s{2} in {3}", _
-                                                 list1.ItemB(0).ToString, list1.ItemB(1).ToString, IIf(list1.ItemB.Count = 2, String.Empty, "..."), GetMonthName(list1.ItemA))
+                                                 firstMonth.ItemB(0).ToString, firstMonth.ItemB(1).ToString, IIf(firstMonth.ItemB.Count = 2, String.Empty, "..."), GetMonthName(firstMonth.ItemA))
                     End Select
                 Case Else
-                    Dim list1 As Couple(Of Integer, List(Of DayOfWeekEnum)) = GetWeekDaysInMonth(0)
-                    Dim list2 As Couple(Of Integer, List(Of DayOfWeekEnum)) = GetWeekDaysInMonth(1)
+                    Dim firstMonth As Couple(Of Integer, List(Of DayOfWeekEnum)) = GetWeekDaysInMonth(0)
+                    Dim secondMonth As Couple(Of Integer, List(Of DayOfWeekEnum)) = GetWeekDaysInMonth(1)
                     desc = String.Format("The {0}s{1} in {2}, {3}s{4} in {5}{6}", _
-                                         list1.ItemB(0).ToString, IIf(list1.ItemB.Count = 1, String.Empty, "..."), GetMonthName(list1.ItemA), _
-                                         list2.ItemB(0).ToString, IIf(list2.ItemB.Count = 1, String.Empty, "..."), GetMonthName(list2.ItemA), _
+                                         firstMonth.ItemB(0).ToString, IIf(firstMonth.ItemB.Count = 1, String.Empty, "..."), GetMonthName(firstMonth.ItemA), _
+                                         secondMonth.ItemB(0).ToString, IIf(secondMonth.ItemB.Count = 1, String.Empty, "..."), GetMonthName(secondMonth.ItemA), _
                                          IIf(WeekDaysInMonth.Count = 2, String.Empty, "..."))
 
             End Select
@@ -616,19 +616,19 @@ Namespace UI.Managers
             Select Case WeeksInMonth.Count
                 Case 0 : Return desc
                 Case 1
-                    Dim list1 As Couple(Of Integer, List(Of StaticWeekMenu)) = GetWeeksInMonth(0)
-                    Select Case list1.ItemB.Count
-                        Case 1 : desc = String.Format("The {0} Week in {1}", GetOrdinalWeek(list1.ItemB(0)), GetMonthName(list1.ItemA))
+                    Dim firstMonth As Couple(Of Integer, List(Of StaticWeekMenu)) = GetWeeksInMonth(0)
+                    Select Case firstMonth.ItemB.Count
+                        Case 1 : desc = String.Format("The {0} Week in {1}", GetOrdinalWeek(firstMonth.ItemB(0)), GetMonthName(firstMonth.ItemA))
                         Case Else
                             desc = String.Format("The {0}, {1} Weeks{2} in {3}", _
-                                                 GetOrdinalWeek(list1.ItemB(0)), GetOrdinalWeek(list1.ItemB(1)), IIf(list1.ItemB.Count = 2, String.Empty, "..."), GetMonthName(list1.ItemA))
+                                                 GetOrdinalWeek(firstMonth.ItemB(0)), GetOrdinalWeek(firstMonth.ItemB(1)), IIf(firstMonth.ItemB.Count = 2, String.Empty, "..."), GetMonthName(firstMonth.ItemA))
                     End Select
                 Case Else
-                    Dim list1 As Couple(Of Integer, List(Of StaticWeekMenu)) = GetWeeksInMonth(0)
-                    Dim list2 As Couple(Of Integer, List(Of StaticWeekMenu)) = GetWeeksInMonth(1)
+                    Dim firstMonth As Couple(Of Integer, List(Of StaticWeekMenu)) = GetWeeksInMonth(0)
+                    Dim secondMonth As Couple(Of Integer, List(Of StaticWeekMenu)) = GetWeeksInMonth(1)
                     desc = String.Format("The {0} Week{1} in {2}, {3} Week{4} in {6}{5}", _
-                                         GetOrdinalWeek(list1.ItemB(0)), IIf(list1.ItemB.Count = 1, "", "..."), GetMonthName(list1.ItemA), _
-                                         GetOrdinalWeek(list2.ItemB(0)), IIf(list2.ItemB.Count = 1, String.Empty, "..."), IIf(WeeksInMonth.Count = 2, "", "..."), GetMonthName(list2.ItemA))
+                                         GetOrdinalWeek(firstMonth.ItemB(0)), IIf(firstMonth.ItemB.Count = 1, "", "..."), GetMonthName(firstMonth.ItemA), _
+                                         GetOrdinalWeek(secondMonth.ItemB(0)), IIf(secondMonth.ItemB.Count = 1, String.Empty, "..."), IIf(WeeksInMonth.Count = 2, "", "..."), GetMonthName(secondMonth.ItemA))
 
             End Select
             Return desc
