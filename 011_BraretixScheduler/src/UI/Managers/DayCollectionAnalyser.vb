@@ -515,7 +515,6 @@ Namespace UI.Managers
 
         Private Function GetThisWeekDayOfMonthMenuDescription() As String
             Dim desc As String = String.Empty
-            Dim mult As New MultipleItems(Of DayOfWeekEnum, MonthEnum)
 
             ' Keyed by month number. With several months, only the first weekday of each of the
             ' first two months is named, and "..." marks further weekdays in that month or further
