@@ -826,14 +826,14 @@ Namespace IP2
             If Not objects.Any(Function(o) IsObjectInProject(o)) Then
                 Return True
             ElseIf objects.Count = 1 Then
-                Dim i_oMsg As StringBuilder = New StringBuilder
+                Dim message As StringBuilder = New StringBuilder
 
-                i_oMsg.AppendLine("The selected object is already in the project.")
-                i_oMsg.AppendLine
-                i_oMsg.AppendLine("Overwrite project's configuration with device configuration?")
+                message.AppendLine("The selected object is already in the project.")
+                message.AppendLine
+                message.AppendLine("Overwrite project's configuration with device configuration?")
 
                 ' For a single object, only an explicit No stops the import.
-                Select Case MessageBox.Show(i_oMsg.ToString, ApplicationInformation.ApplicationName, MessageBoxButtons.YesNo, MessageBoxIcon.Question)
+                Select Case MessageBox.Show(message.ToString, ApplicationInformation.ApplicationName, MessageBoxButtons.YesNo, MessageBoxIcon.Question)
                     Case DialogResult.No
                         Return False
                     Case Else
