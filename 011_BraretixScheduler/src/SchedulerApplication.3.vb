@@ -434,7 +434,7 @@ Partial Public Class SchedulerApplication
     End Function
 
     Private Function GetMethodFromFocusedControl(ByVal value As List(Of Command)) As Command
-        Dim mn As IControlManager
+        Dim controlManager As IControlManager
         If value Is Nothing OrElse value.Count = 0 Then
             Return Nothing
         Else
@@ -446,8 +446,8 @@ Partial Public Class SchedulerApplication
                     Return value(0)
                 Case Else
                     For Each item As Command In value
-                        mn = TryCast(item.MethodOwner, IControlManager)
-                        If Not mn Is Nothing AndAlso mn.Focused Then
+                        controlManager = TryCast(item.MethodOwner, IControlManager)
+                        If Not controlManager Is Nothing AndAlso controlManager.Focused Then
                             Return item
                         End If
                     Next
