@@ -235,7 +235,7 @@ Partial Public Class SchedulerApplication
     ''' </summary>
     Public Function ModifyEnum(ByVal typevalue As Type, ByVal enableSelectEnumButton As Boolean, ByVal enableAddButton As Boolean) As Type
 
-        Dim proName As String = Braretix.Scheduler.Tool.Attribute.GetPropertyDisplayName(MainControl, MainControl.CustomEnumItems.GetType)
+        Dim propertyDisplayName As String = Braretix.Scheduler.Tool.Attribute.GetPropertyDisplayName(MainControl, MainControl.CustomEnumItems.GetType)
         Dim enumItems As EnumEditorList = MainControl.CustomEnumItems
         With enumItems
             Dim dnAtt As DisplayNameAttribute = Braretix.Scheduler.Tool.Attribute.GetTypeDisplayNameAttribute(typevalue)
@@ -255,7 +255,7 @@ Partial Public Class SchedulerApplication
             End If
         End With
 
-        Dim startor As CollectionEditorStartor(Of EnumEditorItem) = New CollectionEditorStartor(Of EnumEditorItem)(Nothing, MainControl, proName, New EnumListEditor(enableSelectEnumButton, enableAddButton, String.Format("{0} Editor", "Enumeration")), MainControl.CustomEnumItems)
+        Dim startor As CollectionEditorStartor(Of EnumEditorItem) = New CollectionEditorStartor(Of EnumEditorItem)(Nothing, MainControl, propertyDisplayName, New EnumListEditor(enableSelectEnumButton, enableAddButton, String.Format("{0} Editor", "Enumeration")), MainControl.CustomEnumItems)
 
         ' The edited list is normalised before the enumeration type is built from it.
         If ShowEnumListEditor(startor, False) Then
@@ -269,9 +269,9 @@ Partial Public Class SchedulerApplication
     End Function
 
     Public Function CreateNewEnum() As Type
-        Dim proName As String = Braretix.Scheduler.Tool.Attribute.GetPropertyDisplayName(MainControl, MainControl.CustomEnumItems.GetType)
+        Dim propertyDisplayName As String = Braretix.Scheduler.Tool.Attribute.GetPropertyDisplayName(MainControl, MainControl.CustomEnumItems.GetType)
         MainControl.CustomEnumItems.Clear()
-        Dim startor As CollectionEditorStartor(Of EnumEditorItem) = New CollectionEditorStartor(Of EnumEditorItem)(Nothing, MainControl, proName, New EnumListEditor(), MainControl.CustomEnumItems)
+        Dim startor As CollectionEditorStartor(Of EnumEditorItem) = New CollectionEditorStartor(Of EnumEditorItem)(Nothing, MainControl, propertyDisplayName, New EnumListEditor(), MainControl.CustomEnumItems)
 
         If ShowEnumListEditor(startor, True) Then
             Braretix.Scheduler.Tool.Text.ResetDisplayNames(MainControl.CustomEnumItems)
