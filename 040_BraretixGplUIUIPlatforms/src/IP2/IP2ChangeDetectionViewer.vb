@@ -741,10 +741,10 @@ Namespace IP2
         Private Sub FillDetails(details As ChangeDetailCollection)
             Me.m_DetailsTree.Nodes.Clear()
 
-            Dim rescolenumerator = m_DetailsTree.ColumnSettings.RootColumnSet.Columns.GetEnumerator()
-            While rescolenumerator.MoveNext()
+            Dim columnEnumerator = m_DetailsTree.ColumnSettings.RootColumnSet.Columns.GetEnumerator()
+            While columnEnumerator.MoveNext()
                 ' Clears any column sort the user applied, so details appear in collection order.
-                rescolenumerator.Current.SortType = SortType.None
+                columnEnumerator.Current.SortType = SortType.None
             End While
 
 
@@ -762,9 +762,9 @@ Namespace IP2
 
             m_DetailsTree.Nodes.Add(nodeToAdd)
 
-            Dim rescolenumerator = m_DetailsTree.ColumnSettings.RootColumnSet.Columns.GetEnumerator()
-            While rescolenumerator.MoveNext()
-                Dim colToAdd As UltraTreeNodeColumn = rescolenumerator.Current
+            Dim columnEnumerator = m_DetailsTree.ColumnSettings.RootColumnSet.Columns.GetEnumerator()
+            While columnEnumerator.MoveNext()
+                Dim colToAdd As UltraTreeNodeColumn = columnEnumerator.Current
 
                 ' A column whose key is not handled below keeps an empty cell.
                 Select Case colToAdd.Key
