@@ -603,7 +603,7 @@ Namespace PlatForms.IP
         Private Function GetEnumerationsXml() As String
             Dim sb As New StringBuilder()
 
-            Dim lenums As New Dictionary(Of String, Type)
+            Dim enumTypesByName As New Dictionary(Of String, Type)
 
             Using writer As XmlWriter = Tool.Text.GetXmlWriter(sb)
 
@@ -630,7 +630,7 @@ Namespace PlatForms.IP
 
                         ' Enumerations are keyed by display name. If two types share a display
                         ' name, only the first type's members are written.
-                        If Not lenums.ContainsKey(enumName) Then lenums.Add(enumName, bSchedule.Type)
+                        If Not enumTypesByName.ContainsKey(enumName) Then enumTypesByName.Add(enumName, bSchedule.Type)
 
                     End If
                 Next
@@ -639,7 +639,7 @@ Namespace PlatForms.IP
 
                 writer.WriteStartElement("Enumerations")
 
-                For Each enumType As Type In lenums.Values
+                For Each enumType As Type In enumTypesByName.Values
 
                     writer.WriteStartElement("Enumeration")
 
@@ -713,7 +713,7 @@ Namespace PlatForms.IP
         End Sub
 
         Private Sub AddEnumerations(xml As String)
-            Dim lenums As New Dictionary(Of String, Type)
+            Dim enumTypesByName As New Dictionary(Of String, Type)
             ' The mapping is cleared before the XML is parsed. If LoadXml or a later step throws,
             ' the mapping stays empty or only partly filled.
             m_Enumerations.Clear()
@@ -727,9 +727,9 @@ Namespace PlatForms.IP
                 ' A name whose type cannot be built returns Nothing and is skipped. Any schedule
                 ' referring to it will then throw below.
                 Dim t As Type = Tool.Enum.UpdateEnumeration(ename, GetEnumListItems(DirectCast(element, XmlElement)), EnumLookupMethod.ByDisplayNameAndMembers)
-                If Not lenums.ContainsKey(ename) AndAlso Not t Is Nothing Then
+                If Not enumTypesByName.ContainsKey(ename) AndAlso Not t Is Nothing Then
 
-                    lenums.Add(ename, t)
+                    enumTypesByName.Add(ename, t)
                 End If
             Next
 
@@ -741,9 +741,9 @@ Namespace PlatForms.IP
                 ' For a duplicate schedule number, the first entry wins and later ones are
                 ' ignored. A schedule naming an enumeration that is not defined, or whose type
                 ' could not be built, throws. That stops the rest of the file from being read.
-                If Not m_Enumerations.ContainsKey(index) AndAlso lenums.ContainsKey(enumName) Then
-                    m_Enumerations.Add(index, lenums(enumName))
-                ElseIf Not lenums.ContainsKey(enumName) Then
+                If Not m_Enumerations.ContainsKey(index) AndAlso enumTypesByName.ContainsKey(enumName) Then
+                    m_Enumerations.Add(index, enumTypesByName(enumName))
+                ElseIf Not enumTypesByName.ContainsKey(enumName) Then
                     Throw New Exception(String.Format("The enumeration '{0}' was not found!", enumName))
                 End If
             Next
