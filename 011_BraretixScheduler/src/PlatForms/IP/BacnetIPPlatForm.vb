@@ -619,13 +619,11 @@ Namespace PlatForms.IP
 
                         Dim enumName As String = Tool.Attribute.GetTypeDisplayNameAttribute(bSchedule.Type).DisplayName
 
-                        Dim sName As String = enumName
-
                         writer.WriteStartElement("Schedule")
                         ' The instance id is written one-based here, and AddEnumerations subtracts
                         ' 1 when reading it back.
                         Tool.Text.WriteXmlAttribute(writer, "number", bSchedule.Index + 1)
-                        Tool.Text.WriteXmlAttribute(writer, "enumeration", sName)
+                        Tool.Text.WriteXmlAttribute(writer, "enumeration", enumName)
                         writer.WriteEndElement()
 
                         ' Enumerations are keyed by display name. If two types share a display
@@ -645,9 +643,7 @@ Namespace PlatForms.IP
 
                     Dim enumName As String = Tool.Attribute.GetTypeDisplayNameAttribute(enumType).DisplayName
 
-                    Dim sName As String = enumName
-
-                    Tool.Text.WriteXmlAttribute(writer, "name", sName)
+                    Tool.Text.WriteXmlAttribute(writer, "name", enumName)
 
                     writer.WriteStartElement("Members")
 
