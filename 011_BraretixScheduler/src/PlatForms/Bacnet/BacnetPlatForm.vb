@@ -123,16 +123,16 @@ Namespace PlatForms.Bacnet
         Protected Overrides Function GetDeviceTemplate() As DeviceTemplate
             Dim deviceInfoService = Device.GetService(Of IDeviceInformationService)()
             Dim dbDevInfoService = Device.GetService(Of IDatabaseDeviceInformationService)()
-            Dim mdlid = String.Empty
+            Dim modelId = String.Empty
             ' The live device information wins over the database copy. With neither, the model id
             ' stays empty.
             If deviceInfoService IsNot Nothing Then
-                mdlid = deviceInfoService.ModelId
+                modelId = deviceInfoService.ModelId
             ElseIf dbDevInfoService IsNot Nothing Then
-                mdlid = dbDevInfoService.ModelId
+                modelId = dbDevInfoService.ModelId
             End If
 
-            Return BacnetDeviceTemplateManager.Instance.GetTemplateForModelType(mdlid)
+            Return BacnetDeviceTemplateManager.Instance.GetTemplateForModelType(modelId)
 
         End Function
 
@@ -174,16 +174,16 @@ Namespace PlatForms.Bacnet
                 Return False
             End If
 
-            Dim mdlid = String.Empty
+            Dim modelId = String.Empty
             If deviceInfoService IsNot Nothing Then
-                mdlid = deviceInfoService.ModelId
+                modelId = deviceInfoService.ModelId
             ElseIf dbDevInfoService IsNot Nothing Then
-                mdlid = dbDevInfoService.ModelId
+                modelId = dbDevInfoService.ModelId
             End If
 
             ' An empty model id passes the check. A non-empty id needs a matching template.
-            If Not String.IsNullOrEmpty(mdlid) Then
-                Dim template = BacnetDeviceTemplateManager.Instance.GetTemplateForModelType(mdlid)
+            If Not String.IsNullOrEmpty(modelId) Then
+                Dim template = BacnetDeviceTemplateManager.Instance.GetTemplateForModelType(modelId)
                 If template Is Nothing Then
                     Return False
                 End If
