@@ -761,10 +761,10 @@ Public Class DefaultLayoutTemplate
 
         Dim allTabs As New List(Of Infragistics.Win.UltraWinTabControl.UltraTab)
 
-        Dim ntabsEnumerator As Infragistics.Win.UltraWinTabControl.UltraTabsCollection.TabEnumerator = tabControl.Tabs.GetEnumerator()
+        Dim tabEnumerator As Infragistics.Win.UltraWinTabControl.UltraTabsCollection.TabEnumerator = tabControl.Tabs.GetEnumerator()
         Dim tab As UltraTab
-        Do While ntabsEnumerator.MoveNext()
-            tab = ntabsEnumerator.Current
+        Do While tabEnumerator.MoveNext()
+            tab = tabEnumerator.Current
             allTabs.Add(tab)
         Loop
 
