@@ -305,20 +305,20 @@ Public Class DefaultLayoutReorderForm
     ''' model node that CreateTreeNode stored.
     ''' </summary>
     Private Sub InsertTreeNodeIntoModel(ByVal treeNodes As Infragistics.Win.UltraWinTree.TreeNodesCollection, ByVal model As IDefaultLayoutTreeNode)
-        Dim objTestNode As Object
+        Dim nodeTag As Object
         Dim modelNode As IDefaultLayoutTreeNode
         Dim treeNode As Infragistics.Win.UltraWinTree.UltraTreeNode
 
         For i As Integer = 0 To treeNodes.Count - 1
             treeNode = treeNodes(i)
-            objTestNode = treeNode.Tag
+            nodeTag = treeNode.Tag
 
-            modelNode = CType(objTestNode, IDefaultLayoutTreeNode)
+            modelNode = CType(nodeTag, IDefaultLayoutTreeNode)
 
             model.ChildNodes.Add(modelNode)
 
             'We have to skip the Editor tabs
-            If TypeOf (objTestNode) Is DefaultLayoutTabContainerNode Then
+            If TypeOf (nodeTag) Is DefaultLayoutTabContainerNode Then
                 ' Index i names the node just added only because model had no children when this
                 ' loop began. A tab container's tree children go under its first model child, the
                 ' tab that UpdateModel left attached.
