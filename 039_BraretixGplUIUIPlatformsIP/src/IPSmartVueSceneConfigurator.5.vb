@@ -104,11 +104,11 @@ Partial Public Class IPSmartVueSceneConfigurator
         End If
         Dim e As Infragistics.Win.UltraWinTree.NodeEnumerator = collection.GetEnumerator
         While e.MoveNext
-            Dim nodeTmp As Infragistics.Win.UltraWinTree.UltraTreeNode = e.Current
-            If nodeTmp.Tag Is smartVueObject Then
-                Return nodeTmp
+            Dim currentNode As Infragistics.Win.UltraWinTree.UltraTreeNode = e.Current
+            If currentNode.Tag Is smartVueObject Then
+                Return currentNode
             Else
-                Dim returnNode As Infragistics.Win.UltraWinTree.UltraTreeNode = GetAssociatedTreeNode(nodeTmp, smartVueObject)
+                Dim returnNode As Infragistics.Win.UltraWinTree.UltraTreeNode = GetAssociatedTreeNode(currentNode, smartVueObject)
                 If returnNode IsNot Nothing Then
                     Return returnNode
                 End If
