@@ -46,7 +46,7 @@ Public Class ScheduleCalendarObjectsManager
 		' Names come from the registered resources, so SetScheduleCalendarResource must run
 		' before a schedule or calendar is configured.
 		SetNames(GetScheduleNames(), GetCalendarNames())
-		Application = New SchedulerApplication(mainForm.MainControl1, CType(Me, IScheduleCalendarDataHolder))
+		Application = New SchedulerApplication(mainForm.MainControl1, Me)
 		Me.Form = CType(Application.MainForm, Main)
 		Application.AsPlugin = False
 	End Sub
