@@ -50,7 +50,7 @@ Public Class IPDisplayableLogicalTree
         Me.m_ResourceManager = resource.ResourceManager
         'init displayable node container dictionary
         Me.m_DisplayableNodeContainerObjects.Add(Me.m_Tree, Me)
-        Me.AddNodesToDisplayableObjects(Me.m_Tree, DirectCast(Me, DisplayableObject))
+        Me.AddNodesToDisplayableObjects(Me.m_Tree, Me)
         If Not (Me.TreeManager Is Nothing) Then
             AddHandler TreeManager.ChangesCancellationStarted, AddressOf OnTreeManagerChangesCancellationStarted
             AddHandler TreeManager.ChangesCancellationFinished, AddressOf OnTreeManagerChangesCancellationFinished
