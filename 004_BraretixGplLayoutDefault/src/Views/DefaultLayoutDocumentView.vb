@@ -86,8 +86,7 @@ Namespace Views
         Public ReadOnly Property DocumentModel() As DefaultLayoutDocument
             Get
                 ' The cast throws when the controller's document is not a DefaultLayoutDocument.
-                Dim document As DefaultLayoutDocument = CType(DocumentController.Document, DefaultLayoutDocument)
-                Return document
+                Return CType(DocumentController.Document, DefaultLayoutDocument)
             End Get
         End Property
 
