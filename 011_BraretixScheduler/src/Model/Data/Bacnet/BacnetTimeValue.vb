@@ -43,8 +43,7 @@ Namespace Model.Data.Bacnet
         ''' neither is present.
         ''' </summary>
         Protected Overrides Function ReadNumericValue(ByVal root As XmlElement) As String
-            Dim value As String = Text.ReadXmlAttribute(root, "BacnetNumeric", Text.ReadXmlAttribute(root, "Numeric", String.Empty))
-            Return value
+            Return Text.ReadXmlAttribute(root, "BacnetNumeric", Text.ReadXmlAttribute(root, "Numeric", String.Empty))
         End Function
 
     End Class

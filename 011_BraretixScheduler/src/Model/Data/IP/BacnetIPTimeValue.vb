@@ -42,8 +42,7 @@ Public Class BacnetIPTimeValue
 
     Protected Overrides Function ReadNumericValue(root As Xml.XmlElement) As String
         ' Prefers the "BacnetNumeric" attribute, falls back to "Numeric", then to empty.
-        Dim bacnetNumeric As String = Tool.Text.ReadXmlAttribute(root, "BacnetNumeric", Tool.Text.ReadXmlAttribute(root, "Numeric", String.Empty))
-        Return bacnetNumeric
+        Return Tool.Text.ReadXmlAttribute(root, "BacnetNumeric", Tool.Text.ReadXmlAttribute(root, "Numeric", String.Empty))
     End Function
 
     '*******************************************************************************************************
