@@ -336,8 +336,7 @@ Namespace PlatForms.Bacnet
             End If
 
             ' The write stores UTF-8 bytes, so the read decodes with UTF-8 to round-trip.
-            Dim data = System.Text.Encoding.UTF8.GetString(service.ReadFile(Device, name))
-            Return data
+            Return System.Text.Encoding.UTF8.GetString(service.ReadFile(Device, name))
         End Function
 
 
