@@ -601,8 +601,7 @@ Public Class IP2PlatForm
                         Return If(int32Value.HasValue, DirectCast(int32Value, Object), Nothing)
                     End If
 
-                    Dim int32Value2 = CInt(jsonValue)
-                    Return int32Value2
+                    Return CInt(jsonValue)
 
                 Case ScheduleType.UnsignedInteger
 
@@ -611,8 +610,7 @@ Public Class IP2PlatForm
                         Return If(uint32Value.HasValue, DirectCast(uint32Value, Object), Nothing)
                     End If
 
-                    Dim uint32Value2 = CUInt(jsonValue)
-                    Return uint32Value2
+                    Return CUInt(jsonValue)
 
                 Case ScheduleType.Float
 
@@ -621,8 +619,7 @@ Public Class IP2PlatForm
                         Return If(singleValue.HasValue, DirectCast(singleValue, Object), Nothing)
                     End If
 
-                    Dim singleValue2 = CSng(jsonValue)
-                    Return singleValue2
+                    Return CSng(jsonValue)
 
             End Select
         Catch ex As Exception
