@@ -147,8 +147,7 @@ Namespace UI.Enums
             ' The conversion uses the current culture. For example, "12" becomes 12 for an Integer
             ' property. "abc" or an empty text throws for Integer, so nothing is written. For a
             ' String property an empty text is written as "".
-            Dim value As Object = System.Convert.ChangeType(Me.SourceControl.Text, Me.DestinationPropertyInfo.PropertyType)
-            Return value
+            Return System.Convert.ChangeType(Me.SourceControl.Text, Me.DestinationPropertyInfo.PropertyType)
         End Function
 
         Public Overridable Sub SetControlValue()
