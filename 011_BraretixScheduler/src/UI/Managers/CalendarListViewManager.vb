@@ -16,8 +16,7 @@ Namespace UI.Managers
       Get
         ' Reports focus only while the month panel is shown and the application is in calendar
         ' mode; the setter ignores assignments.
-        Dim selected = m_Panel.Visible AndAlso Application.ControlType = Enums.ControlType.CalendarType
-        Return selected
+        Return m_Panel.Visible AndAlso Application.ControlType = Enums.ControlType.CalendarType
       End Get
       Set(value As Boolean)
         'Nothing to do
