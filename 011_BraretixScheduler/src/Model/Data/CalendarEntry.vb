@@ -363,7 +363,7 @@ Namespace Model.Data
         ''' <returns>boolean value</returns>
         Public Function IsEmpty() As Boolean Implements IBinaryData.IsEmpty
             ' True only when DataType is 0 and Date is either missing or IsDateAny.
-            Return (Me.DataType = 0 AndAlso (Me.Date Is Nothing OrElse Me.Date.IsDateAny))
+            Return (Me.DataType = RecurringType.Date AndAlso (Me.Date Is Nothing OrElse Me.Date.IsDateAny))
         End Function
     End Class
 End Namespace
