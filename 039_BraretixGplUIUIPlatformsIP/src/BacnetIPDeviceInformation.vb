@@ -60,19 +60,17 @@ Partial Public Class BacnetIPDeviceInformation
 	End Sub
 
 	Private Sub UpdateImages()
-		' This local list shadows the m_ImageList field. Inside this method, bare m_ImageList
-		' means the bitmaps to dispose, and Me.m_ImageList means the ImageList used by the grid.
-		Dim m_ImageList As New List(Of Bitmap)
+		Dim imagesToDispose As New List(Of Bitmap)
 
 		If Braretix.Shared.Runtime.CustomizablePropertyManager.Exists(Me.GetType, "RepeatHS") Then
 			If Me.lblRefresh.Image IsNot Nothing Then
-				m_ImageList.Add(CType(Me.lblRefresh.Image, Bitmap))
+				imagesToDispose.Add(CType(Me.lblRefresh.Image, Bitmap))
 			End If
 			Me.lblRefresh.Image = CType(Braretix.Shared.Runtime.CustomizablePropertyManager.GetPropertyValue(Me.GetType, "RepeatHS"), Bitmap)
 		End If
 		If Braretix.Shared.Runtime.CustomizablePropertyManager.Exists(Me.GetType, "Copy") Then
 			If Me.lblCopy.Image IsNot Nothing Then
-				m_ImageList.Add(CType(Me.lblCopy.Image, Bitmap))
+				imagesToDispose.Add(CType(Me.lblCopy.Image, Bitmap))
 			End If
 			Me.lblCopy.Image = CType(Braretix.Shared.Runtime.CustomizablePropertyManager.GetPropertyValue(Me.GetType, "Copy"), Bitmap)
 		End If
@@ -83,7 +81,7 @@ Partial Public Class BacnetIPDeviceInformation
 			newImages.Add(CType(Braretix.Shared.Runtime.CustomizablePropertyManager.GetPropertyValue(Me.GetType, "DeviceNotCommissionned"), Bitmap))
 
 			For Each i As Image In Me.m_ImageList.Images
-				m_ImageList.Add(CType(i, Bitmap))
+				imagesToDispose.Add(CType(i, Bitmap))
 			Next
 
 			' Clear drops the key names too, so the keys are set again below.
@@ -96,7 +94,7 @@ Partial Public Class BacnetIPDeviceInformation
 		End If
 		' The replaced bitmaps are disposed only after the labels and the ImageList point at
 		' the new ones.
-		Braretix.Shared.Runtime.CustomizablePropertyManager.DisposeImages(m_ImageList.ToArray)
+		Braretix.Shared.Runtime.CustomizablePropertyManager.DisposeImages(imagesToDispose.ToArray)
 	End Sub
 
 	Private Sub ShowOfflineInformation()
