@@ -290,11 +290,11 @@ Namespace UI.Managers
         Private Function IsDecimalSeparator(ByVal keyCode As Keys, ByVal modifiers As Keys) As Boolean
             ' Modifiers are OR-ed into the key code, so a separator key pressed with Shift, Ctrl
             ' or Alt never matches.
-            Dim m_FinalKeyCode As Keys = keyCode Or modifiers
-            If m_FinalKeyCode.Equals(Keys.Decimal) Then 'decimal pad or Separator
+            Dim finalKeyCode As Keys = keyCode Or modifiers
+            If finalKeyCode.Equals(Keys.Decimal) Then 'decimal pad or Separator
                 Return True
             Else
-                Return (m_SeparatorKeyCode = m_FinalKeyCode)
+                Return (m_SeparatorKeyCode = finalKeyCode)
             End If
         End Function
 
