@@ -63,12 +63,12 @@ Public Class IPDisplayableLogicalTreeFolder
 		If TreeNode.ChildNodes.Count = 0 OrElse MessageBox.Show("Do you really want to remove this node from the tree?", ApplicationInformation.ApplicationName, MessageBoxButtons.YesNo, MessageBoxIcon.Question) = DialogResult.Yes Then
 
 			'Suppression
-			Dim m_Parent As IDisplayableObject = obj.Parent
+			Dim parentObject As IDisplayableObject = obj.Parent
 			m_TreeNode.Remove()
 
 			'Suppression de la sélection
-			If m_Parent IsNot Nothing Then
-				TreeManager.RequestSelection(New IDisplayableObject() {m_Parent})
+			If parentObject IsNot Nothing Then
+				TreeManager.RequestSelection(New IDisplayableObject() {parentObject})
 			End If
 
 		End If
