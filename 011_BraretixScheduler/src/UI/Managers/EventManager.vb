@@ -1070,13 +1070,13 @@ Namespace UI.Managers
             Return Nothing
         End Function
 
-        Private Function IsInside(ByVal interval1date1 As Date, ByVal interval1date2 As Date, ByVal intervalfdate1 As Date, ByVal intervalfdate2 As Date) As Boolean
+        Private Function IsInside(ByVal innerStart As Date, ByVal innerEnd As Date, ByVal outerStart As Date, ByVal outerEnd As Date) As Boolean
             ' Both ends are inclusive, so this is True only when both dates fall within the second
             ' interval.
-            Select Case interval1date1
-                Case intervalfdate1 To intervalfdate2
-                    Select Case interval1date2
-                        Case intervalfdate1 To intervalfdate2
+            Select Case innerStart
+                Case outerStart To outerEnd
+                    Select Case innerEnd
+                        Case outerStart To outerEnd
                             Return True
                         Case Else
                             Return False
