@@ -202,19 +202,19 @@ Namespace UI
     Public Function GetValueEditor() As Infragistics.Win.EmbeddableEditorBase
       Return TableEventEditorManager.EventsManager.EventAgent.Editor
     End Function
-    Public Sub Load(items1 As List(Of Items.DCAppointment), items2 As List(Of SpecialDayEventItem), item As Model.Data.Schedule)
+    Public Sub Load(weekEvents As List(Of Items.DCAppointment), specialDayEvents As List(Of SpecialDayEventItem), item As Model.Data.Schedule)
       ' The list and the week view load in separate Try blocks. A failure in one is logged and
       ' does not stop the other from loading.
       Try
         ' Existing list items are cleared first, so a reload does not add duplicates.
         ListViewManager.ListView.Items.Clear()
-        Me.ListViewManager.AddItems(items2)
+        Me.ListViewManager.AddItems(specialDayEvents)
       Catch ex As Exception
         Logger.Error("An error occurred while adding new special day event:", ex)
       End Try
 
       Try
-        Me.WeekViewManager.AddItems(items1)
+        Me.WeekViewManager.AddItems(weekEvents)
       Catch ex As Exception
         Logger.Error("An error occurred while adding new schedule event:", ex)
       End Try
