@@ -951,7 +951,7 @@ Namespace UI.Managers
 
 
         Public Function IsControlOwner(ByVal ctrl As Control) As Boolean Implements IControlManager.IsControlOwner
-            Return CBool(ctrl Is DayView)
+            Return ctrl Is DayView
         End Function
 
         Public Function SelectedItemsCount() As Integer Implements IControlManager.SelectedItemsCount
