@@ -114,7 +114,7 @@ Namespace Model.Data
 
                     ' Once the schedule has a type code, it overrides the code stored in the
                     ' record. The first typed entry read sets the schedule's type code.
-                    If (Schedule.TypeCode <> 0) Then
+                    If (Schedule.TypeCode <> ScheduleType.Null) Then
                         m_Index = Schedule.TypeCode
                     Else
                         Schedule.TypeCode = m_Index
@@ -203,7 +203,7 @@ Namespace Model.Data
                 valueType = [Enum].GetScheduleType(Value)
                 ' This conversion replaces Value itself, not only what is written. TypeName and
                 ' TypeIndex still carry the type detected before the conversion.
-                If valueType <> Schedule.TypeCode AndAlso Schedule.TypeCode <> 0 Then
+                If valueType <> Schedule.TypeCode AndAlso Schedule.TypeCode <> ScheduleType.Null Then
                     Value = Convert.ToValue(Schedule.TypeCode, [Value].ToString(), Schedule.Type)
                 End If
                 ' This is checked again because the conversion above can yield a null value.
@@ -241,7 +241,7 @@ Namespace Model.Data
             ' TypeIndex 0 or NotDefined gives an empty value. Otherwise the type comes from the
             ' schedule first, then from TypeValueName, and last from the index itself.
             If m_Index <> 0 AndAlso m_Index <> ScheduleType.NotDefined Then
-                If Schedule.TypeCode <> 0 Then
+                If Schedule.TypeCode <> ScheduleType.Null Then
                     systemType = Schedule.Type
                 Else
                     If [Enum].Exist(typeName) Then
