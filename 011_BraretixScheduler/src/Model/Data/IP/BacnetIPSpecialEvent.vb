@@ -89,8 +89,8 @@ Public Class BacnetIPSpecialEvent
         Dim valuesByTime As New SortedDictionary(Of String, TimeValue)
 
         For Each ipTimeValue As BacnetIPTimeValue In Me.ListOfTimeValues
-            Dim hour As Date = ipTimeValue.Time.ToSystemDate()
-            Dim key As String = hour.ToString("HH:mm:ss")
+            Dim valueTime As Date = ipTimeValue.Time.ToSystemDate()
+            Dim key As String = valueTime.ToString("HH:mm:ss")
 
             ' The value #00:00 would crush the resolution value
             If ipTimeValue.EndOfPeriod AndAlso key = "00:00:00" Then Continue For
