@@ -840,23 +840,23 @@ Namespace IP2
                         Return True
                 End Select
             Else
-                Dim i_oMsg As StringBuilder = New StringBuilder
+                Dim message As StringBuilder = New StringBuilder
 
-                i_oMsg.AppendLine("At least one of the objects selected is already in the project.")
-                i_oMsg.AppendLine
-                i_oMsg.AppendLine("Overwrite project's configurations with device configurations?")
-                i_oMsg.AppendLine
-                i_oMsg.AppendLine("Choose <Yes> to overwrite existing project's configurations.")
-                i_oMsg.AppendLine
-                i_oMsg.AppendLine("Choose <No> to prevent overwrite of existing project's configurations.")
-                i_oMsg.AppendLine
-                i_oMsg.AppendLine("Choose <Cancel> to cancel the operation.")
+                message.AppendLine("At least one of the objects selected is already in the project.")
+                message.AppendLine
+                message.AppendLine("Overwrite project's configurations with device configurations?")
+                message.AppendLine
+                message.AppendLine("Choose <Yes> to overwrite existing project's configurations.")
+                message.AppendLine
+                message.AppendLine("Choose <No> to prevent overwrite of existing project's configurations.")
+                message.AppendLine
+                message.AppendLine("Choose <Cancel> to cancel the operation.")
 
-                Dim i_oMode As DialogResult = MessageBox.Show(i_oMsg.ToString, ApplicationInformation.ApplicationName, MessageBoxButtons.YesNoCancel, MessageBoxIcon.Question)
+                Dim answer As DialogResult = MessageBox.Show(message.ToString, ApplicationInformation.ApplicationName, MessageBoxButtons.YesNoCancel, MessageBoxIcon.Question)
 
-                If i_oMode = DialogResult.Cancel Then
+                If answer = DialogResult.Cancel Then
                     Return False
-                ElseIf i_oMode = DialogResult.No Then
+                ElseIf answer = DialogResult.No Then
                     objects.RemoveAll(Function(o) IsObjectInProject(o))
                 End If
 
