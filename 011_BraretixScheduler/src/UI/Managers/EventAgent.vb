@@ -825,9 +825,7 @@ Namespace UI.Managers
 
             ' The new appointment takes the manager's IdentifierID and this agent's Key. It is not
             ' added to the calendar here.
-            Dim item = New DCAppointment(EventManager.IdentifierID, Key, startDate, endDate)
-
-            Return item
+            Return New DCAppointment(EventManager.IdentifierID, Key, startDate, endDate)
 
         End Function
 
