@@ -134,9 +134,7 @@ Public MustInherit Class EventAgentBase
     End Sub
 
     Private Function IsAllDayEvent(startDate As Date, endDate As Date) As Boolean
-        Dim isAll = False
-
-        Return isAll
+        Return False
     End Function
 
 #End Region
