@@ -106,9 +106,7 @@ Namespace Model.Data.IP
 
             Dim bacnetDevice As IBacnetDevice = TryCast(Device, IBacnetDevice)
 
-            Dim response As Byte() = Nothing
-
-            Return response
+            Return Nothing
         End Function
 
         Private Function IsDeviceConfigOnline(device As IDevice,
