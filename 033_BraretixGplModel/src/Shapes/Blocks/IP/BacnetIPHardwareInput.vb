@@ -22,8 +22,7 @@ Namespace Shapes.Blocks.IP
                 ' document or not yet bound to a resource. Without this check the cast below would
                 ' have nothing to read a name from.
                 If Document Is Nothing OrElse IndexProperty.Resource Is Nothing Then
-                    Dim index = ResourceManager.GetResourceDisplayName(GetType(BacnetIPHardwareInputResource))
-                    Return index
+                    Return ResourceManager.GetResourceDisplayName(GetType(BacnetIPHardwareInputResource))
                 End If
 
                 Return DirectCast(IndexProperty.Resource, BacnetIPHardwareInputResource).GetDefaultNameToDisplay
@@ -428,8 +427,7 @@ Namespace Shapes.Blocks.IP
                 ' This falls back to the resource type's display name while the block is outside a
                 ' document or has no bound resource.
                 If Document Is Nothing OrElse IndexProperty.Resource Is Nothing Then
-                    Dim index = ResourceManager.GetResourceDisplayName(GetType(IPLcdScreenResource))
-                    Return index
+                    Return ResourceManager.GetResourceDisplayName(GetType(IPLcdScreenResource))
                 End If
 
                 Return DirectCast(IndexProperty.Resource, IPLcdScreenResource).GetDefaultNameToDisplay
