@@ -403,7 +403,7 @@ Namespace Configuration.IP
         Protected Overrides Sub WriteVirtualPropertiesToXmlNode(node As XmlNode)
             MyBase.WriteVirtualPropertiesToXmlNode(node)
             ' Always 1, the module that the fixed instance 107 is created on.
-            XmlTools.WriteElementValueFromPath(node, "Configuration\ModuleNumber", CInt(1))
+            XmlTools.WriteElementValueFromPath(node, "Configuration\ModuleNumber", 1)
         End Sub
 
     End Class
