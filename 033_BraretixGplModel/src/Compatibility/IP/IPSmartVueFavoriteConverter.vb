@@ -49,7 +49,7 @@ Public Class IPSmartVueFavoriteConverter
         For Each favorite In resourceManager.Favorites.GetAllTheFavoritesFromResource(fromResource, resourceManager.Favorites.UnsupportedGroups).OfType(Of Configuration.ShortStack.SmartVueFavorite).ToList()
             ' The legacy favorite's module object type picks the matching IP input. If the IP
             ' module has no such input, that favorite stays in the unsupported groups unchanged.
-            Dim replacementResource = CType(toResource, Configuration.IP.IPSmartVueModuleResource).GetInputResource(CType(favorite, Configuration.ShortStack.SmartVueFavorite).ModuleObjectType.Value, False)
+            Dim replacementResource = toResource.GetInputResource(favorite.ModuleObjectType.Value, False)
             If replacementResource IsNot Nothing Then
                 Dim replacementFavorite = New Favorite(replacementResource)
                 ' The new favorite is saved before it takes the old one's place in its group.
@@ -64,7 +64,7 @@ Public Class IPSmartVueFavoriteConverter
 
     Private Sub ConvertSmartVueFavoritesFromBacnetToIP(ByVal fromResource As Configuration.Bacnet.BacnetSmartVueModuleResource, ByVal toResource As Configuration.IP.IPSmartVueModuleResource, ByVal resourceManager As ResourceManager)
         For Each favorite In resourceManager.Favorites.GetAllTheFavoritesFromResource(fromResource, resourceManager.Favorites.UnsupportedGroups).OfType(Of Configuration.Bacnet.SmartVueFavorite).ToList()
-            Dim replacementResource = CType(toResource, Configuration.IP.IPSmartVueModuleResource).GetInputResource(CType(favorite, Configuration.Bacnet.SmartVueFavorite).ModuleObjectType.Value, False)
+            Dim replacementResource = toResource.GetInputResource(favorite.ModuleObjectType.Value, False)
             If replacementResource IsNot Nothing Then
                 Dim replacementFavorite = New Favorite(replacementResource)
                 CType(replacementFavorite, [Shared].Properties.Component).Save()
@@ -78,7 +78,7 @@ Public Class IPSmartVueFavoriteConverter
         ' IP favorites point at per-input object resources, not at the module. So the loop walks
         ' the unsupported object resources, and each favorite becomes a legacy favorite on the
         ' module, keyed by the input type.
-        For Each resource In GetBacnetIPSmartVueModuleObjectResources(CType(resourceManager.UnsupportedResources, List(Of ResourceUsageInfo)), CType(fromResource, Configuration.IP.IPSmartVueModuleResource))
+        For Each resource In GetBacnetIPSmartVueModuleObjectResources(resourceManager.UnsupportedResources, fromResource)
             For Each ipFavorite In resourceManager.Favorites.GetAllTheFavoritesFromResource(resource, resourceManager.Favorites.UnsupportedGroups)
                 Dim shortStackFavorite As Favorite = New Configuration.ShortStack.SmartVueFavorite(toResource, resource.InputType.Value)
                 CType(shortStackFavorite, [Shared].Properties.Component).Save()
@@ -91,7 +91,7 @@ Public Class IPSmartVueFavoriteConverter
     End Sub
 
     Private Sub ConvertSmartVueFavoritesFromIPToBacnet(ByVal fromResource As Configuration.IP.IPSmartVueModuleResource, ByVal toResource As Configuration.Bacnet.BacnetSmartVueModuleResource, ByVal resourceManager As ResourceManager)
-        For Each resource In GetBacnetIPSmartVueModuleObjectResources(CType(resourceManager.UnsupportedResources, List(Of ResourceUsageInfo)), CType(fromResource, Configuration.IP.IPSmartVueModuleResource))
+        For Each resource In GetBacnetIPSmartVueModuleObjectResources(resourceManager.UnsupportedResources, fromResource)
             For Each ipFavorite In resourceManager.Favorites.GetAllTheFavoritesFromResource(resource, resourceManager.Favorites.UnsupportedGroups)
                 Dim BacnetFavorite As Favorite = New Configuration.Bacnet.SmartVueFavorite(toResource, resource.InputType.Value)
                 CType(BacnetFavorite, [Shared].Properties.Component).Save()
