@@ -60,7 +60,7 @@ Namespace Compatibility.IP
             ' whatever properties were copied before the failure.
             Try
                 'Copy the values with the same name in the new resource
-                AdvancedResourceCopyRule.CopyResource(fromResource, CType(toResource, AdvancedConfigurableResource), False)
+                AdvancedResourceCopyRule.CopyResource(fromResource, toResource, False)
             Catch ex As Exception
                 NLog.LogManager.GetLogger("PlatformTraceSource").Error(String.Format("Unable to copy all resource '{0}' properties.", fromResource.GetDefaultNameToDisplay()), ex)
             End Try
@@ -91,7 +91,7 @@ Namespace Compatibility.IP
             End If
             Try
                 'Copy the values with the same name in the new resource
-                AdvancedResourceCopyRule.CopyResource(fromResource, CType(toResource, AdvancedConfigurableResource), False)
+                AdvancedResourceCopyRule.CopyResource(fromResource, toResource, False)
             Catch ex As Exception
                 NLog.LogManager.GetLogger("PlatformTraceSource").Error(String.Format("Unable to copy all resource '{0}' properties.", fromResource.GetDefaultNameToDisplay()), ex)
             End Try
