@@ -205,7 +205,7 @@ Namespace Shapes.Blocks.IP
 
                     ' InitializePort only sets SI-based formats, so the ports are converted to the
                     ' project's measurement system straight away.
-                    Me.ChangeMeasurementSystem(resource.ResourceManager.Project.MeasurementSystem, CType(resource, IPGenericExtensionResource))
+                    Me.ChangeMeasurementSystem(resource.ResourceManager.Project.MeasurementSystem, resource)
                 End If
             End If
         End Sub
