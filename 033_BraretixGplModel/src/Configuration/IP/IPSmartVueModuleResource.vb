@@ -337,7 +337,7 @@ Browsable(False)>
 
     Public Function GetObjectInstanceId(inputType As SmartVueInputType) As Integer
       ' Worked example: module index 0 and a type value of 0 give 5000 + 10 + 1 = 5011.
-      Return 5000 + (Me.Index + 1) * 10 + (inputType + 1)
+      Return ObjectInstanceIdOffset + (Me.Index + 1) * 10 + (inputType + 1)
     End Function
 
     Public Function GetObjectIdentifier(inputType As SmartVueInputType) As Network.Data.Bacnet.ObjectIdentifier
