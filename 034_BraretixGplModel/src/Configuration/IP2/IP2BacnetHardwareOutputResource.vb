@@ -245,8 +245,8 @@ Namespace Configuration.IP2
         Public Overrides Function GetTrendLogRecords() As List(Of Platforms.IP.ITrendLogRecord)
             ' DirectCast throws InvalidCastException if the trend log resource is not a
             ' BacnetIPObjectResource. If it is Nothing, the result is an empty list.
-            Dim ioModule = DirectCast(Me.GetTrendLogResource(), BacnetIPObjectResource)
-            Return If(ioModule?.GetTrendLogRecords(),
+            Dim trendLogResource = DirectCast(Me.GetTrendLogResource(), BacnetIPObjectResource)
+            Return If(trendLogResource?.GetTrendLogRecords(),
                 New List(Of Platforms.IP.ITrendLogRecord)())
         End Function
 
