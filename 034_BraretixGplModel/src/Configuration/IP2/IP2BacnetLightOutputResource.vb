@@ -250,9 +250,9 @@ Namespace Configuration.IP2
         End Function
 
         Public Overrides Function GetTrendLogRecords() As List(Of ITrendLogRecord)
-            Dim object0Resource As BacnetIPObjectResource = Me.GetTrendLogResource()
+            Dim trendLogResource As BacnetIPObjectResource = Me.GetTrendLogResource()
             ' With no trend log resource an empty list is returned, never Nothing.
-            Dim iRecords As List(Of ITrendLogRecord) = If(object0Resource?.GetTrendLogRecords(), New List(Of ITrendLogRecord)())
+            Dim iRecords As List(Of ITrendLogRecord) = If(trendLogResource?.GetTrendLogRecords(), New List(Of ITrendLogRecord)())
             Return iRecords
         End Function
 
