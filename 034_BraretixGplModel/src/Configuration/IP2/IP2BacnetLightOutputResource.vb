@@ -252,8 +252,7 @@ Namespace Configuration.IP2
         Public Overrides Function GetTrendLogRecords() As List(Of ITrendLogRecord)
             Dim trendLogResource As BacnetIPObjectResource = Me.GetTrendLogResource()
             ' With no trend log resource an empty list is returned, never Nothing.
-            Dim iRecords As List(Of ITrendLogRecord) = If(trendLogResource?.GetTrendLogRecords(), New List(Of ITrendLogRecord)())
-            Return iRecords
+            Return If(trendLogResource?.GetTrendLogRecords(), New List(Of ITrendLogRecord)())
         End Function
 
         Public Function ProvideWriteRequests() As List(Of IP2ConfigurationRequest) Implements IIP2Resource.ProvideWriteRequests
