@@ -768,8 +768,7 @@ Public Class LogicalTreeResource
         Dim deviceJson As String = GetTreeDataFromDevice(platform)
 
         'Compute a crc from device tree
-        Dim crc As UInteger = GetCRCValue(deviceJson)
-        Return crc
+        Return GetCRCValue(deviceJson)
     End Function
 
     Public Sub ClearTree()
@@ -904,8 +903,7 @@ Public Class LogicalTreeResource
             content = DirectCast(platform.Device, Network.Data.INetworkObject).GetService(Of Network.Data.Services.IFileService).ReadFile(filePath)
         Catch ex As System.IO.FileNotFoundException
             'But If device's file is not found ( when device running old firmware ) , erase the local file with an empty json (new format slightly differ from old one )
-            Dim temp = New LogicalTree()
-            Return temp.ToJson()
+            Return New LogicalTree().ToJson()
         End Try
 
         Return GetUniqueJsonPresentation(Text.Encoding.UTF8.GetString(content))
@@ -928,11 +926,7 @@ Public Class LogicalTreeResource
     End Sub
 
     Private Function GetDataTreeCrc() As UInteger
-        Dim crc As UInteger = 0
-
-        crc = GetCRCValue(GetUniqueJsonPresentation(Tree.Value.ToJson()))
-
-        Return crc
+        Return GetCRCValue(GetUniqueJsonPresentation(Tree.Value.ToJson()))
     End Function
 
     ''' <summary>
@@ -951,9 +945,7 @@ Public Class LogicalTreeResource
         'Bind tree with resource such as to associate unbinded active nodes with resources on uniqueness
         ResourceBindingHelper.BindNodes(tmp, True)
 
-        Dim json As String = tmp.ToJson()
-
-        Return json
+        Return tmp.ToJson()
     End Function
 
 
@@ -968,15 +960,12 @@ Public Class LogicalTreeResource
 
             Dim result = crc.ComputeHash(Text.Encoding.UTF8.GetBytes(json))
 
-            Dim crcValue = [Shared].Tools.BinaryConverter.ToUInt32(result)
-            Return crcValue
+            Return [Shared].Tools.BinaryConverter.ToUInt32(result)
         End Using
     End Function
 
     Private Function GetEmptyTreeCRCValue() As UInteger
-        Dim tmp As LogicalTree = New LogicalTree()
-
-        Return GetCRCValue(tmp.ToJson())
+        Return GetCRCValue(New LogicalTree().ToJson())
 
     End Function
 
