@@ -978,12 +978,12 @@ Public Class LogicalTreeResource
     ''' device file.
     ''' </summary>
     Private Function DeviceCrcMatches(ByVal currentCrc As UInteger, ByVal deviceCrc As UInteger, ByVal platform As Platforms.Platform) As Boolean
-        Dim tmp As UInteger = ReadDataTreeSignatureFromDevice(platform)
+        Dim storedSignature As UInteger = ReadDataTreeSignatureFromDevice(platform)
         If deviceCrc = GetEmptyTreeCRCValue() Then
             Return True
         End If
 
-        If deviceCrc <> tmp Then
+        If deviceCrc <> storedSignature Then
             If deviceCrc = currentCrc Then
                 Return True
             End If
