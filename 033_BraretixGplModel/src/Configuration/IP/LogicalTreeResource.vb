@@ -936,16 +936,16 @@ Public Class LogicalTreeResource
     ''' <param name="value"></param>
     ''' <returns>The json of the tree without the firmware folder.</returns>
     Private Function GetUniqueJsonPresentation(ByVal value As String) As String
-        Dim tmp = New LogicalTree()
-        LoadJSon(tmp, value)
+        Dim parsedTree = New LogicalTree()
+        LoadJSon(parsedTree, value)
 
         'Remove firmware folder if exists
-        RemoveFirmwareFolder(tmp)
+        RemoveFirmwareFolder(parsedTree)
 
         'Bind tree with resource such as to associate unbinded active nodes with resources on uniqueness
-        ResourceBindingHelper.BindNodes(tmp, True)
+        ResourceBindingHelper.BindNodes(parsedTree, True)
 
-        Return tmp.ToJson()
+        Return parsedTree.ToJson()
     End Function
 
 
