@@ -258,10 +258,10 @@ Namespace Configuration.IP2
         Public Function ProvideWriteRequests() As List(Of IP2ConfigurationRequest) Implements IIP2Resource.ProvideWriteRequests
             Dim writeRequests As New List(Of IP2ConfigurationRequest)
 
-            Dim deviceConfigurationRequest1 As IP2ConfigurationRequest = Me.CreateDeviceConfigurationWriteRequest()
+            Dim deviceConfigurationWriteRequest As IP2ConfigurationRequest = Me.CreateDeviceConfigurationWriteRequest()
             ' A request that could not be created is skipped, so the list may be empty.
-            If deviceConfigurationRequest1 IsNot Nothing Then
-                writeRequests.Add(deviceConfigurationRequest1)
+            If deviceConfigurationWriteRequest IsNot Nothing Then
+                writeRequests.Add(deviceConfigurationWriteRequest)
             End If
 
             Return writeRequests
@@ -271,9 +271,9 @@ Namespace Configuration.IP2
             Dim readRequests As New List(Of IP2ConfigurationRequest)
 
             ' A read request that could not be created is skipped, so the list may be empty.
-            Dim deviceConfigurationRequest1 As IP2ConfigurationRequest = Me.CreateDeviceConfigurationReadRequest()
-            If deviceConfigurationRequest1 IsNot Nothing Then
-                readRequests.Add(deviceConfigurationRequest1)
+            Dim deviceConfigurationReadRequest As IP2ConfigurationRequest = Me.CreateDeviceConfigurationReadRequest()
+            If deviceConfigurationReadRequest IsNot Nothing Then
+                readRequests.Add(deviceConfigurationReadRequest)
             End If
 
             Return readRequests
