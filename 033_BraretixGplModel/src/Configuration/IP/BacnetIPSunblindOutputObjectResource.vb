@@ -173,9 +173,9 @@ Namespace Configuration.IP
                 If Me.OutputObjectType.Value = BacnetIPSunblindOutputObjectType.Rotation Then
                     ' Index is zero-based, so Index 0 gives "SOR1". Every output type other than
                     ' Rotation gives "SOT".
-                    Return "SOR" & CStr(CInt(Me.Index) + 1)
+                    Return "SOR" & CStr(Me.Index + 1)
                 Else
-                    Return "SOT" & CStr(CInt(Me.Index) + 1)
+                    Return "SOT" & CStr(Me.Index + 1)
                 End If
             End Get
         End Property
