@@ -615,18 +615,18 @@ Public Class BacnetIPIOResourceConverter
       ' The module resource's index is the plain module number, not the hundred-based channel
       ' index. A missing module is created with its default ModuleId and saved before the floating
       ' output is attached to it.
-      Dim mod1 = DirectCast(project.ResourceManager.GetResourceInfo(GetType(BacnetIPIOModuleResource), moduleId, True), BacnetIPIOModuleResource)
-      If mod1 Is Nothing Then
-        mod1 = DirectCast(project.ResourceManager.CreateInactiveResource(GetType(BacnetIPIOModuleResource), moduleId), BacnetIPIOModuleResource)
-        mod1.ModuleId.Value = BacnetIPIOModuleResource.GetDefaultIOModuleId(mod1)
-        mod1.Save()
+      Dim ioModule = DirectCast(project.ResourceManager.GetResourceInfo(GetType(BacnetIPIOModuleResource), moduleId, True), BacnetIPIOModuleResource)
+      If ioModule Is Nothing Then
+        ioModule = DirectCast(project.ResourceManager.CreateInactiveResource(GetType(BacnetIPIOModuleResource), moduleId), BacnetIPIOModuleResource)
+        ioModule.ModuleId.Value = BacnetIPIOModuleResource.GetDefaultIOModuleId(ioModule)
+        ioModule.Save()
       End If
       'get index for new resource 
       Dim nIndex = (moduleId + 1) * 100
       ' The first floating output on module n gets (n + 1) * 100, for example 200 on module 1.
       ' Later ones get the highest existing index plus one, so 200 and 201 give 202. Sorting
       ' ascending makes Last the highest.
-      Dim existingFloatingOutputs = mod1.GetFloatingOutputResources()
+      Dim existingFloatingOutputs = ioModule.GetFloatingOutputResources()
       If existingFloatingOutputs.Count <> 0 Then
         existingFloatingOutputs.Sort(Function(m1, m2) m1.Index.CompareTo(m2.Index))
         nIndex = existingFloatingOutputs.Last().Index + 1
@@ -634,15 +634,15 @@ Public Class BacnetIPIOResourceConverter
       toResource = DirectCast(project.ResourceManager.CreateInactiveResource(GetType(BacnetIPFloatingOutputResource), nIndex), BacnetIPFloatingOutputResource)
 
       ' The module is recorded as provider of the new floating output.
-      project.ResourceManager.AddRelation(mod1, toResource, ResourceRelationshipType.SingleOwnership)
+      project.ResourceManager.AddRelation(ioModule, toResource, ResourceRelationshipType.SingleOwnership)
 
       ' A pair member is set only when its output lies on the chosen module; one on another module
       ' leaves the target's default in place. With the close output on module 1 and the open
       ' output on module 2, only CloseOutput is set.
-      If oModuleIndex <> -1 AndAlso oModuleResourceOffset = mod1.Index Then
+      If oModuleIndex <> -1 AndAlso oModuleResourceOffset = ioModule.Index Then
         toResource.OpenOutput.Value = oModuleIndex
       End If
-      If moduleIndex <> -1 AndAlso moduleResourceOffset = mod1.Index Then
+      If moduleIndex <> -1 AndAlso moduleResourceOffset = ioModule.Index Then
         toResource.CloseOutput.Value = moduleIndex
       End If
     Catch ex As Exception
@@ -848,27 +848,27 @@ Public Class BacnetIPIOResourceConverter
       End If
       'we take first the module where the close output belong as the close output is used to calculate the channel for the floating resource
       Dim moduleId = If(moduleIndex <> -1, moduleResourceOffset, oModuleResourceOffset)
-      Dim mod1 = DirectCast(project.ResourceManager.GetResourceInfo(GetType(BacnetIPIOModuleResource), moduleId, True), BacnetIPIOModuleResource)
-      If mod1 Is Nothing Then
-        mod1 = DirectCast(project.ResourceManager.CreateInactiveResource(GetType(BacnetIPIOModuleResource), moduleId), BacnetIPIOModuleResource)
-        mod1.ModuleId.Value = BacnetIPIOModuleResource.GetDefaultIOModuleId(mod1)
-        mod1.Save()
+      Dim ioModule = DirectCast(project.ResourceManager.GetResourceInfo(GetType(BacnetIPIOModuleResource), moduleId, True), BacnetIPIOModuleResource)
+      If ioModule Is Nothing Then
+        ioModule = DirectCast(project.ResourceManager.CreateInactiveResource(GetType(BacnetIPIOModuleResource), moduleId), BacnetIPIOModuleResource)
+        ioModule.ModuleId.Value = BacnetIPIOModuleResource.GetDefaultIOModuleId(ioModule)
+        ioModule.Save()
       End If
       'get index for new resource 
       Dim nIndex = (moduleId + 1) * 100
-      Dim existingFloatingOutputs = mod1.GetFloatingOutputResources()
+      Dim existingFloatingOutputs = ioModule.GetFloatingOutputResources()
       If existingFloatingOutputs.Count <> 0 Then
         existingFloatingOutputs.Sort(Function(m1, m2) m1.Index.CompareTo(m2.Index))
         nIndex = existingFloatingOutputs.Last().Index + 1
       End If
       toResource = DirectCast(project.ResourceManager.CreateInactiveResource(GetType(BacnetIPFloatingOutputResource), nIndex), BacnetIPFloatingOutputResource)
 
-      project.ResourceManager.AddRelation(mod1, toResource, ResourceRelationshipType.SingleOwnership)
+      project.ResourceManager.AddRelation(ioModule, toResource, ResourceRelationshipType.SingleOwnership)
 
-      If oModuleIndex <> -1 AndAlso oModuleResourceOffset = mod1.Index Then
+      If oModuleIndex <> -1 AndAlso oModuleResourceOffset = ioModule.Index Then
         toResource.OpenOutput.Value = oModuleIndex
       End If
-      If moduleIndex <> -1 AndAlso moduleResourceOffset = mod1.Index Then
+      If moduleIndex <> -1 AndAlso moduleResourceOffset = ioModule.Index Then
         toResource.CloseOutput.Value = moduleIndex
       End If
     Catch ex As Exception
@@ -1042,13 +1042,13 @@ Public Class BacnetIPIOResourceConverter
 
       ' Module resources are indexed by plain module number; a missing one is created and saved
       ' with its default ModuleId.
-      Dim mod1 = DirectCast(project.ResourceManager.GetResourceInfo(GetType(BacnetIPIOModuleResource), moduleIndex, True), BacnetIPIOModuleResource)
-      If mod1 Is Nothing Then
-        mod1 = DirectCast(project.ResourceManager.CreateInactiveResource(GetType(BacnetIPIOModuleResource), moduleIndex), BacnetIPIOModuleResource)
-        mod1.ModuleId.Value = BacnetIPIOModuleResource.GetDefaultIOModuleId(mod1)
-        mod1.Save()
+      Dim ioModule = DirectCast(project.ResourceManager.GetResourceInfo(GetType(BacnetIPIOModuleResource), moduleIndex, True), BacnetIPIOModuleResource)
+      If ioModule Is Nothing Then
+        ioModule = DirectCast(project.ResourceManager.CreateInactiveResource(GetType(BacnetIPIOModuleResource), moduleIndex), BacnetIPIOModuleResource)
+        ioModule.ModuleId.Value = BacnetIPIOModuleResource.GetDefaultIOModuleId(ioModule)
+        ioModule.Save()
       End If
-      toResource = mod1.GetInputResources().Find(Function(r) r.Index = lIndex)
+      toResource = ioModule.GetInputResources().Find(Function(r) r.Index = lIndex)
     Catch ex As Exception
       LogManager.GetLogger("PlatformTraceSource").[Error]($"Unable to create new resource of type '{toRessourceType.FullName}'", ex)
     End Try
@@ -1133,13 +1133,13 @@ Public Class BacnetIPIOResourceConverter
       ' none has lIndex, Nothing is returned.
       Dim lIndex = ConvertOutputIndexToModuleBasedIndex(fromResource, project, moduleIndex)
 
-      Dim mod1 = DirectCast(project.ResourceManager.GetResourceInfo(GetType(BacnetIPIOModuleResource), moduleIndex, True), BacnetIPIOModuleResource)
-      If mod1 Is Nothing Then
-        mod1 = DirectCast(project.ResourceManager.CreateInactiveResource(GetType(BacnetIPIOModuleResource), moduleIndex), BacnetIPIOModuleResource)
-        mod1.ModuleId.Value = BacnetIPIOModuleResource.GetDefaultIOModuleId(mod1)
-        mod1.Save()
+      Dim ioModule = DirectCast(project.ResourceManager.GetResourceInfo(GetType(BacnetIPIOModuleResource), moduleIndex, True), BacnetIPIOModuleResource)
+      If ioModule Is Nothing Then
+        ioModule = DirectCast(project.ResourceManager.CreateInactiveResource(GetType(BacnetIPIOModuleResource), moduleIndex), BacnetIPIOModuleResource)
+        ioModule.ModuleId.Value = BacnetIPIOModuleResource.GetDefaultIOModuleId(ioModule)
+        ioModule.Save()
       End If
-      toResource = mod1.GetOutputResources().Find(Function(r) r.Index = lIndex)
+      toResource = ioModule.GetOutputResources().Find(Function(r) r.Index = lIndex)
     Catch ex As Exception
       LogManager.GetLogger("PlatformTraceSource").[Error]($"Unable to create new resource of type '{toRessourceType.FullName}'", ex)
     End Try
