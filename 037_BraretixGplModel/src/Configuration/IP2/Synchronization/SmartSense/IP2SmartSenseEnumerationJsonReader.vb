@@ -133,9 +133,9 @@ Namespace Configuration.IP2.Synchronization.SmartSense
         ' is set to an empty string. If the property is missing, the current key is kept.
         Dim enumerationIndex As Integer = enumIndex - 1
         Dim enumFullKey As String = String.Empty
-        Dim enum1 As SmartSenseEnumeration = Me.ObjectToRead.EnumerationManager.GetEnumeration(enumerationIndex)
-        If enum1 IsNot Nothing Then
-          enumFullKey = enum1.FullKey
+        Dim foundEnumeration As SmartSenseEnumeration = Me.ObjectToRead.EnumerationManager.GetEnumeration(enumerationIndex)
+        If foundEnumeration IsNot Nothing Then
+          enumFullKey = foundEnumeration.FullKey
         End If
         Me.ObjectToRead.Enumeration.Value.EnumerationFullKey.FastSetValue(enumFullKey)
       End If
