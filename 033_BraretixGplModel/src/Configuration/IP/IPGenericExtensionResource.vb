@@ -334,11 +334,11 @@ Namespace Configuration.IP
             ' Only points without an id (0 or less) get one. The seed is the clock ticks masked to
             ' a non-negative Int32.
             If point.Id.Value <= 0 Then
-                Dim num As New Random(CInt(DateTime.Now.Ticks And &H7FFFFFFF))
+                Dim randomGenerator As New Random(CInt(DateTime.Now.Ticks And &H7FFFFFFF))
 
                 Do
                     ' The upper bound is exclusive, so ids fall in 1..65534.
-                    Dim randomValue As Integer = num.[Next](1, 65535)
+                    Dim randomValue As Integer = randomGenerator.[Next](1, 65535)
                     ' The point being added is already in Points, but its id is not positive, so
                     ' it cannot match here. A value held by another point is dropped and a new one
                     ' is drawn.
