@@ -63,13 +63,13 @@ Namespace Compilation.IP.Tasks
                ' One message per resource covers all its bad points. For example, 3 bad points
                ' give "Point 'X' and 2 others must be fixed."
                If Not points.Count = 0 Then
-                  Dim txtAS As String = String.Empty
+                  Dim othersText As String = String.Empty
                   If points.Count = 2 Then
-                     txtAS = "and another "
+                     othersText = "and another "
                   ElseIf points.Count > 2 Then
-                     txtAS = String.Format("and {0} others ", points.Count - 1) 'decrease the first point
+                     othersText = String.Format("and {0} others ", points.Count - 1) 'decrease the first point
                   End If 'Else there is only the first point
-                  Dim pointMsg As String = String.Format("Point '{0}' {1}{2} be fixed.", points(0).Name.Value, txtAS, strLevel)
+                  Dim pointMsg As String = String.Format("Point '{0}' {1}{2} be fixed.", points(0).Name.Value, othersText, strLevel)
 
                   compiler.GenerateCompilationError(info, Nothing, String.Format("Leading or trailing spaces should not be used in point names. {0}", pointMsg), Me.ErrorSeverity)
 
