@@ -78,8 +78,8 @@ Namespace Configuration.IP2.ChangeDetection
 
         Private Function PrepareForItemAddition(ByVal item As ChangeDetectionResult) As Boolean
             ' -1 tells the overload that there is no caller index to adjust.
-            Dim wildNull As Integer = -1
-            Return Me.PrepareForItemAddition(item, wildNull)
+            Dim noCallerIndex As Integer = -1
+            Return Me.PrepareForItemAddition(item, noCallerIndex)
         End Function
 
         ''' <summary>
