@@ -308,7 +308,7 @@ Namespace Configuration.IP
                 Return ResourceManager.Project.DevicePlatform.GetResourceMaximumIndex(Me.GetType())
             Else
                 ' Without a platform, all three ports (0 to 2) are offered.
-                Return 2
+                Return MaxRs485Ports
             End If
         End Function
 
