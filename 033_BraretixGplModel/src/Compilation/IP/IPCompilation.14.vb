@@ -145,7 +145,7 @@ Namespace Compilation.IP
          ' The device index sits in the upper bits and the point id in the lower 16, so the id has
          ' to stay below 65536 or it spills into the device bits. For example, device 3 with point
          ' 5 gives (3 << 16) Or 5 = 196613.
-         lIndex = (lDeviceResource.Index << DefaultWritePriority) Or lPoint.Id.Value
+         lIndex = (lDeviceResource.Index << 16) Or lPoint.Id.Value
 
          If generationMode = InstructionGenerationMode.WriteValue Then
             m_Compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushData, "Push " & lIndex & " to specify the device index and point id to write.", New IPDataParameter(lIndex)))

@@ -29,7 +29,7 @@ Namespace Compilation.IP
       ' Packed index layout is resource index in the upper bits and element number in the low 16
       ' bits. For example, index 2 and element 3 give (2 << 16) Or 3 = 131075. Element numbers
       ' must stay below 65536 or they overlap the index bits.
-      Dim indexCopy As Integer = block.Index << DefaultWritePriority
+      Dim indexCopy As Integer = block.Index << 16
       Dim inputOrOutputIndex As Integer
 
       If generationMode = InstructionGenerationMode.WriteValue Then
@@ -157,7 +157,7 @@ Namespace Compilation.IP
       Dim point As IPGenericExtensionPoint = resource.Points.Value.FirstOrDefault(Function(p As IPGenericExtensionPoint) p.Name.Value = name AndAlso p.AccessType.Value = accessType)
       ' This uses the resource's index rather than the block's index, in the same layout as the
       ' MultiSensor index. For example, resource 1 and point id 5 give 65541.
-      Dim indexCopy As Integer = (resource.Index << DefaultWritePriority) Or point.Id.Value
+      Dim indexCopy As Integer = (resource.Index << 16) Or point.Id.Value
 
       ' Push the element number to select the option value
       If generationMode = InstructionGenerationMode.WriteValue Then
