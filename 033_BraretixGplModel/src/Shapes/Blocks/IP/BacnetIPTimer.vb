@@ -185,9 +185,9 @@ Public Class BacnetIPTimer
 
     Private Sub CreatePorts()
         'Input ports
-        Me.InputPorts.Add(New InputPort(Me, "Input", PortType.Input, False, CType(3, Network.Data.Bacnet.CommandPriority)))
-        Me.InputPorts.Add(New InputPort(Me, "InitValue", PortType.Input, False, CType(1, Network.Data.Bacnet.CommandPriority)))
-        Me.InputPorts.Add(New InputPort(Me, "Reset", PortType.Input, False, CType(2, Network.Data.Bacnet.CommandPriority)))
+        Me.InputPorts.Add(New InputPort(Me, "Input", PortType.Input, False, 3))
+        Me.InputPorts.Add(New InputPort(Me, "InitValue", PortType.Input, False, 1))
+        Me.InputPorts.Add(New InputPort(Me, "Reset", PortType.Input, False, 2))
         'Output ports
         Me.OutputPorts.Add(New OutputPort(Me, "Output", PortType.Output))
         Me.OutputPorts.Add(New OutputPort(Me, "Number", PortType.Output))
