@@ -120,7 +120,7 @@ Namespace Configuration.IP
         ''' </summary>
         Protected Overrides ReadOnly Property ConfigurableObjectTypes As ObjectType()
             Get
-                Return New ObjectType() {Braretix.Network.Data.Bacnet.ObjectType.MultiStateInput, Braretix.Network.Data.Bacnet.ObjectType.BinaryInput, CType(0, Braretix.Network.Data.Bacnet.ObjectType)}
+                Return New ObjectType() {Braretix.Network.Data.Bacnet.ObjectType.MultiStateInput, Braretix.Network.Data.Bacnet.ObjectType.BinaryInput, Braretix.Network.Data.Bacnet.ObjectType.AnalogInput}
             End Get
         End Property
 
@@ -136,7 +136,7 @@ Namespace Configuration.IP
                 ElseIf Me.SignalInterpretation.Value = BacnetIPInputSignalInterpretation.Digital Then
                     Return Braretix.Network.Data.Bacnet.ObjectType.BinaryInput
                 Else
-                    Return CType(0, Braretix.Network.Data.Bacnet.ObjectType)
+                    Return Braretix.Network.Data.Bacnet.ObjectType.AnalogInput
                 End If
             End Get
         End Property
