@@ -103,7 +103,7 @@ Namespace Shapes.Blocks.IP2
         End If
 
         ' Outside a project this returns the enumeration's zero value.
-        Return (CType(0, Network.Data.MeasurementSystem))
+        Return (Network.Data.MeasurementSystem.Metric)
       End Get
       Set(value As Network.Data.MeasurementSystem)
         ' The assigned value is ignored. Ports are reformatted from the project's own measurement
