@@ -19,13 +19,13 @@ Public Class IP2MultiSensorObjectGfxConfigurationAnalyzer
         MyBase.SetupDiffRules(diffAnalyzer, resource)
 
         ' The cast holds only for types accepted by CanAnalyze.
-        Dim tmp As IP2MultiSensorBacnetObjectResource = CType(resource, IP2MultiSensorBacnetObjectResource)
+        Dim multiSensorObjectResource As IP2MultiSensorBacnetObjectResource = CType(resource, IP2MultiSensorBacnetObjectResource)
 
         'braretix/ipci/io-objects/multi-sensor/resource:11xx1.cov-increment
-        diffAnalyzer.Rules.Add(New JsonDiffFloatCompareRule(New JsonDiffRegExPath("\.cov-increment$"), NumericPrecisionAttribute.GetNumberOfDecimals(tmp.CovIncrement)))
+        diffAnalyzer.Rules.Add(New JsonDiffFloatCompareRule(New JsonDiffRegExPath("\.cov-increment$"), NumericPrecisionAttribute.GetNumberOfDecimals(multiSensorObjectResource.CovIncrement)))
 
         'resource.alarm
-        Dim bacnetIPAnalogAlarm As IP.BacnetIPAnalogAlarm = TryCast(tmp.AlarmProperty.Value, IP.BacnetIPAnalogAlarm)
+        Dim bacnetIPAnalogAlarm As IP.BacnetIPAnalogAlarm = TryCast(multiSensorObjectResource.AlarmProperty.Value, IP.BacnetIPAnalogAlarm)
 
         'braretix/ipci/io-objects/multi-sensor/resource:11xx1.alarm.high-limit
         diffAnalyzer.Rules.Add(New JsonDiffFloatCompareRule(New JsonDiffRegExPath("\.high-limit$"), NumericPrecisionAttribute.GetNumberOfDecimals(CType(bacnetIPAnalogAlarm?.HighLimit, ObjectProperty))))

@@ -18,10 +18,10 @@ Public Class IP2VavActuatorCommandGfxConfigurationAnalyzer
         MyBase.SetupDiffRules(diffAnalyzer, resource)
 
         ' The cast holds only for types that CanAnalyze accepts.
-        Dim tmp As IP2VavActuatorCommandResource = CType(resource, IP2VavActuatorCommandResource)
+        Dim commandResource As IP2VavActuatorCommandResource = CType(resource, IP2VavActuatorCommandResource)
 
         'braretix/ipci/io-objects/vel-v-act-3p-cmd/resource:11xxx.cov-increment
-        diffAnalyzer.Rules.Add(New JsonDiffFloatCompareRule(New JsonDiffRegExPath("\.cov-increment$"), NumericPrecisionAttribute.GetNumberOfDecimals(tmp.CovIncrement)))
+        diffAnalyzer.Rules.Add(New JsonDiffFloatCompareRule(New JsonDiffRegExPath("\.cov-increment$"), NumericPrecisionAttribute.GetNumberOfDecimals(commandResource.CovIncrement)))
 
         'braretix/ipci/io-objects/vel-v-act-3p-cmd/resource:11xxx.minimum
         diffAnalyzer.Rules.Add(New JsonDiffFloatCompareRule(New JsonDiffRegExPath("\.minimum$"), 4))
@@ -30,7 +30,7 @@ Public Class IP2VavActuatorCommandGfxConfigurationAnalyzer
         diffAnalyzer.Rules.Add(New JsonDiffFloatCompareRule(New JsonDiffRegExPath("\.maximum$"), 4))
 
         'braretix/ipci/io-objects/vel-v-act-3p-cmd/resource:11xxx.default-value
-        diffAnalyzer.Rules.Add(New JsonDiffFloatCompareRule(New JsonDiffRegExPath("\.default-value$"), NumericPrecisionAttribute.GetNumberOfDecimals(tmp.DefaultValue)))
+        diffAnalyzer.Rules.Add(New JsonDiffFloatCompareRule(New JsonDiffRegExPath("\.default-value$"), NumericPrecisionAttribute.GetNumberOfDecimals(commandResource.DefaultValue)))
 
         'braretix/ipci/io-objects/vel-v-act-3p-cmd/resource:11xxx.period
         diffAnalyzer.Rules.Add(New JsonDiffFloatCompareRule(New JsonDiffRegExPath("\.period$"), 4))
@@ -42,7 +42,7 @@ Public Class IP2VavActuatorCommandGfxConfigurationAnalyzer
         diffAnalyzer.Rules.Add(New JsonDiffFloatCompareRule(New JsonDiffRegExPath("\.warm-up-time$"), 4))
 
         'resource.alarm
-        Dim bacnetIPAnalogAlarm As IP.BacnetIPAnalogAlarm = TryCast(tmp.AlarmProperty.Value, IP.BacnetIPAnalogAlarm)
+        Dim bacnetIPAnalogAlarm As IP.BacnetIPAnalogAlarm = TryCast(commandResource.AlarmProperty.Value, IP.BacnetIPAnalogAlarm)
 
         'braretix/ipci/io-objects/vel-v-act-3p-cmd/resource:11xxx.alarm.high-limit
         diffAnalyzer.Rules.Add(New JsonDiffFloatCompareRule(New JsonDiffRegExPath("\.high-limit$"), NumericPrecisionAttribute.GetNumberOfDecimals(CType(bacnetIPAnalogAlarm?.HighLimit, ObjectProperty))))

@@ -20,7 +20,7 @@ Public Class IP2VavActuatorPositionGfxConfigurationAnalyzer
     Protected Overrides Sub SetupDiffRules(ByVal diffAnalyzer As JsonDiffAnalyzer, ByVal resource As IIP2Resource)
         MyBase.SetupDiffRules(diffAnalyzer, resource)
 
-        Dim tmp As IP2VavActuatorPositionResource = CType(resource, IP2VavActuatorPositionResource)
+        Dim positionResource As IP2VavActuatorPositionResource = CType(resource, IP2VavActuatorPositionResource)
 
         'braretix/ipci/io-objects/vel-v-act-3p/resource:11xxx.signal-offset
         diffAnalyzer.Rules.Add(New JsonDiffFloatCompareRule(New JsonDiffRegExPath("\.signal-offset$"), 4))
@@ -50,7 +50,7 @@ Public Class IP2VavActuatorPositionGfxConfigurationAnalyzer
         diffAnalyzer.Rules.Add(New JsonDiffFloatCompareRule(New JsonDiffRegExPath("\.default-value$"), 4))
 
         'braretix/ipci/io-objects/vel-v-act-3p/resource:11xxx.cov-increment
-        diffAnalyzer.Rules.Add(New JsonDiffFloatCompareRule(New JsonDiffRegExPath("\.cov-increment$"), NumericPrecisionAttribute.GetNumberOfDecimals(tmp.CovIncrement)))
+        diffAnalyzer.Rules.Add(New JsonDiffFloatCompareRule(New JsonDiffRegExPath("\.cov-increment$"), NumericPrecisionAttribute.GetNumberOfDecimals(positionResource.CovIncrement)))
 
         'braretix/ipci/io-objects/vel-v-act-3p/resource:11xxx.lookup-table[].x
         diffAnalyzer.Rules.Add(New JsonDiffFloatCompareRule(New JsonDiffRegExPath("\.lookup-table\[\d+\]\.x$"), 4))
@@ -59,7 +59,7 @@ Public Class IP2VavActuatorPositionGfxConfigurationAnalyzer
         diffAnalyzer.Rules.Add(New JsonDiffFloatCompareRule(New JsonDiffRegExPath("\.lookup-table\[\d+\]\.y$"), 4))
 
         'resource.alarm
-        Dim bacnetIPAnalogAlarm As IP.BacnetIPAnalogAlarm = TryCast(tmp.AlarmProperty.Value, IP.BacnetIPAnalogAlarm)
+        Dim bacnetIPAnalogAlarm As IP.BacnetIPAnalogAlarm = TryCast(positionResource.AlarmProperty.Value, IP.BacnetIPAnalogAlarm)
 
         'braretix/ipci/io-objects/vel-v-act-3p/resource:11xxx.alarm.high-limit
         diffAnalyzer.Rules.Add(New JsonDiffFloatCompareRule(New JsonDiffRegExPath("\.high-limit$"), NumericPrecisionAttribute.GetNumberOfDecimals(CType(bacnetIPAnalogAlarm?.HighLimit, ObjectProperty))))

@@ -23,7 +23,7 @@ Public Class IP2VavDiffPressureGfxConfigurationAnalyzer
 
         ' CanAnalyze admits only this type and its subclasses, so the cast holds when callers
         ' check CanAnalyze first. Any other type throws here.
-        Dim tmp As IP2VavDiffPressureResource = CType(resource, IP2VavDiffPressureResource)
+        Dim diffPressureResource As IP2VavDiffPressureResource = CType(resource, IP2VavDiffPressureResource)
 
         'braretix/ipci/io-objects/vel-v-diffpr/resource:11xxx.signal-offset
         diffAnalyzer.Rules.Add(New JsonDiffFloatCompareRule(New JsonDiffRegExPath("\.signal-offset$"), 4))
@@ -62,7 +62,7 @@ Public Class IP2VavDiffPressureGfxConfigurationAnalyzer
         diffAnalyzer.Rules.Add(New JsonDiffFloatCompareRule(New JsonDiffRegExPath("\.lookup-table\[\d+\]\.y$"), 4))
 
         'resource.alarm
-        Dim bacnetIPAnalogAlarm As IP.BacnetIPAnalogAlarm = TryCast(tmp.AlarmProperty.Value, IP.BacnetIPAnalogAlarm)
+        Dim bacnetIPAnalogAlarm As IP.BacnetIPAnalogAlarm = TryCast(diffPressureResource.AlarmProperty.Value, IP.BacnetIPAnalogAlarm)
 
         'braretix/ipci/io-objects/vel-v-diffpr/resource:11xxx.alarm.high-limit
         diffAnalyzer.Rules.Add(New JsonDiffFloatCompareRule(New JsonDiffRegExPath("\.high-limit$"), NumericPrecisionAttribute.GetNumberOfDecimals(CType(bacnetIPAnalogAlarm?.HighLimit, ObjectProperty))))
