@@ -158,19 +158,19 @@ Namespace Configuration.IP2
             For Each children As JContainer In node.Children(Of JContainer)()
                 ' A fresh instance per entry keeps a partly read gear out of the collection when
                 ' validation throws.
-                Dim tmp As IP2DaliControlGearInfo = New IP2DaliControlGearInfo()
+                Dim gearInfo As IP2DaliControlGearInfo = New IP2DaliControlGearInfo()
 
                 Try
-                    ObjectJsonHelper.ReadFromJToken(tmp, DirectCast(TryCast(children, JProperty).Value, JContainer))
+                    ObjectJsonHelper.ReadFromJToken(gearInfo, DirectCast(TryCast(children, JProperty).Value, JContainer))
                     ' An existing gear with the same key is removed first, because OnInserting
                     ' refuses duplicates. A later entry therefore replaces an earlier one, both
                     ' across reads and within one response.
-                    Dim item = ObjectToRead.FindControlGearInfo(tmp.Key)
+                    Dim item = ObjectToRead.FindControlGearInfo(gearInfo.Key)
                     If item IsNot Nothing Then
                         ObjectToRead.Remove(item)
                     End If
 
-                    ObjectToRead.Add(tmp)
+                    ObjectToRead.Add(gearInfo)
                 Catch ex As Exception
                     ' Object not added to collection
                 End Try
