@@ -58,7 +58,7 @@ Public Class BacnetIPObjectReference
     ''' type with no standard class gives an empty list.
     ''' </summary>
     Private Function OnGetPropertyIdentifiersForObject(objectProp As ObjectProperty) As List(Of PropertyEnumMember)
-        Dim _tmpList = New List(Of PropertyEnumMember)
+        Dim _propertyMembers = New List(Of PropertyEnumMember)
 
         ' Get the proper object
         Dim _objId = New ObjectIdentifier(ObjectType.Value, ObjectInstance.Value)
@@ -73,12 +73,12 @@ Public Class BacnetIPObjectReference
 
             ' Built only to enumerate its properties; the standard type needs a two-argument
             ' constructor whose second argument is an ObjectIdentifier, the first being Nothing.
-            Dim _tmpStdObj = CType(Activator.CreateInstance(_objId.GetAssociatedStandardObjectType(), Nothing, _objId), StandardBacnetObject)
+            Dim _standardObject = CType(Activator.CreateInstance(_objId.GetAssociatedStandardObjectType(), Nothing, _objId), StandardBacnetObject)
 
             'Now Fill the enumerations
-            For Each prp As BacnetProperty In _tmpStdObj.Properties
+            For Each prp As BacnetProperty In _standardObject.Properties
                 If (IsPropertyTypeIncludedInSupportedTypes(prp, _supportedTypes)) Then
-                    _tmpList.Add(New PropertyEnumMember(CDbl(prp.PropertyIdentifier), prp.Name))
+                    _propertyMembers.Add(New PropertyEnumMember(CDbl(prp.PropertyIdentifier), prp.Name))
                 End If
             Next
 
@@ -86,10 +86,10 @@ Public Class BacnetIPObjectReference
 
         ' Unsorted, the list keeps the property order of the standard object.
         If objectProp.HasAttribute(Of CustomEnumProviderAttribute) AndAlso objectProp.GetAttribute(Of CustomEnumProviderAttribute)().SortMembers Then
-            _tmpList = _tmpList.OrderBy(Function(member) member.Name).ToList()
+            _propertyMembers = _propertyMembers.OrderBy(Function(member) member.Name).ToList()
         End If
 
-        Return _tmpList
+        Return _propertyMembers
     End Function
 
     ''' <summary>
