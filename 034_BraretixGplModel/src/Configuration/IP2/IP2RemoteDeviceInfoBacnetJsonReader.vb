@@ -80,10 +80,10 @@ Namespace Configuration.IP2
                 ReadIpPortFromJObject(node)
             ElseIf prop Is ObjectToRead.DiscoveryStatus Then
                 Dim discoveryStatus As IP2RemoteDiscoveryStatus
-                Dim tmpString As String = CStr(DirectCast(node.SelectToken(AttributeResolver.GetJsonPropertyName(prop))?.Parent, JProperty)?.Value)
+                Dim discoveryStatusText As String = CStr(DirectCast(node.SelectToken(AttributeResolver.GetJsonPropertyName(prop))?.Parent, JProperty)?.Value)
 
                 ' Parsing ignores case. An unrecognised value leaves DiscoveryStatus unchanged.
-                If [Enum].TryParse(tmpString, True, discoveryStatus) Then
+                If [Enum].TryParse(discoveryStatusText, True, discoveryStatus) Then
                     ObjectToRead.DiscoveryStatus.FastSetValue(discoveryStatus)
                 End If
             Else
