@@ -32,12 +32,12 @@ Namespace Platforms.IP2
 			Get
 				' Loaded on first access and kept for the process lifetime, including an empty or
 				' partial list after a load failure.
-				Dim tmp = _DevicePackagesInfos
-				If tmp Is Nothing Then
-					tmp = GetDevicePackagesInfos()
-					_DevicePackagesInfos = tmp
+				Dim cachedInfos = _DevicePackagesInfos
+				If cachedInfos Is Nothing Then
+					cachedInfos = GetDevicePackagesInfos()
+					_DevicePackagesInfos = cachedInfos
 				End If
-				Return tmp
+				Return cachedInfos
 			End Get
 		End Property
 
@@ -47,14 +47,14 @@ Namespace Platforms.IP2
 		Public ReadOnly Property InstalledPackages() As Dictionary(Of PackageInfo, Version)
 			Get
 				' Queried from the device on first access and cached per instance.
-				' ResetRequirements clears it, so the next access queries again. Reading into tmp
+				' ResetRequirements clears it, so the next access queries again. Reading into a local
 				' keeps a concurrent reset from making this return Nothing.
-				Dim tmp = m_InstalledPackages
-				If tmp Is Nothing Then
-					tmp = GetInstalledPackages()
-					m_InstalledPackages = tmp
+				Dim cachedPackages = m_InstalledPackages
+				If cachedPackages Is Nothing Then
+					cachedPackages = GetInstalledPackages()
+					m_InstalledPackages = cachedPackages
 				End If
-				Return tmp
+				Return cachedPackages
 			End Get
 		End Property
 
