@@ -186,12 +186,12 @@ Namespace Compilation.IP
                 Return
             End If
 
-            Dim icoder = TryCast(node.Block, CodeScanTime)
+            Dim scanTimeBlock = TryCast(node.Block, CodeScanTime)
             m_Compiler.Output.AddCodeInstruction(
                 New IPInstruction(
                     IPInstructionCode.GetScanTime,
                     "Read code scan time",
-                    New LiteralParameter(icoder.ScanTimeUnit, 1)))
+                    New LiteralParameter(scanTimeBlock.ScanTimeUnit, 1)))
         End Sub
 
         Protected Overridable Sub GenerateRealTimeClock(ByVal compiler As StackBased.StackBasedCodeCompiler, ByVal node As StackBased.CompilationNode, ByVal generationMode As StackBased.InstructionGenerationMode, ByVal port As Shapes.Blocks.IPort)
