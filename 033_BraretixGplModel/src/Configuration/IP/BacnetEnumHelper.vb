@@ -42,7 +42,6 @@ Namespace Configuration.IP
             Dim enuration As Enumeration = format.GetEnumeration(project)
             Dim ret As New List(Of String)
             If enuration IsNot Nothing Then
-                Dim newEnum As String = String.Empty
                 For Each member As IEnumerationMember In enuration.Members
                     ret.Add(member.TextValue)
                 Next
