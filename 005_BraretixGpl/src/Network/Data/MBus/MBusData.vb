@@ -350,12 +350,12 @@ Namespace Network.Data.MBus
 
             ' Load point
             For Each pointNode In node.SelectNodes("Point")
-                Dim point__1 As New MBusPointInfo()
+                Dim point As New MBusPointInfo()
                 ' A point is added only after it reads without error. A point that throws, such as
                 ' one failing validation, is left out, and the rest still load.
                 Try
-                    ObjectXmlHelper.ReadFromXmlNode(point__1, DirectCast(pointNode, XmlNode))
-                    Me.ObjectToRead.Add(point__1)
+                    ObjectXmlHelper.ReadFromXmlNode(point, DirectCast(pointNode, XmlNode))
+                    Me.ObjectToRead.Add(point)
                 Catch ex As Exception
                 End Try
             Next
