@@ -352,12 +352,12 @@ Public Class NLightDisplayableDeviceResourceGroup
         Dim ModelDisplayableObject As Braretix.Network.Win.ObjectTree.DisplayableObjectGroup = AddModelToDisplayableObjects(model)
         ' Matching is by reference to the resource, so calling this again for a device already
         ' shown reuses its node instead of adding a second one.
-        Dim Obj As IPDisplayableResource = Enumerable.OfType(Of IPDisplayableResource)(ModelDisplayableObject.DisplayableObjects).FirstOrDefault(Function(displayableResource As IPDisplayableResource) displayableResource.Resource Is deviceResource)
-        If Obj Is Nothing Then
-            Obj = New IPDisplayableResource(ModelDisplayableObject, deviceResource)
-            ModelDisplayableObject.DisplayableObjects.Add(Obj)
+        Dim deviceDisplayable As IPDisplayableResource = Enumerable.OfType(Of IPDisplayableResource)(ModelDisplayableObject.DisplayableObjects).FirstOrDefault(Function(displayableResource As IPDisplayableResource) displayableResource.Resource Is deviceResource)
+        If deviceDisplayable Is Nothing Then
+            deviceDisplayable = New IPDisplayableResource(ModelDisplayableObject, deviceResource)
+            ModelDisplayableObject.DisplayableObjects.Add(deviceDisplayable)
         End If
-        Return Obj
+        Return deviceDisplayable
     End Function
 
     ''' <summary>
@@ -377,10 +377,10 @@ Public Class NLightDisplayableDeviceResourceGroup
         Dim ModelDisplayableObject As Braretix.Network.Win.ObjectTree.DisplayableObjectGroup = FindModelDisplayableObject(model)
         If ModelDisplayableObject Is Nothing Then Exit Sub
 
-        Dim Obj As IPDisplayableResource = Enumerable.OfType(Of IPDisplayableResource)(ModelDisplayableObject.DisplayableObjects).FirstOrDefault(Function(displayableResource As IPDisplayableResource) displayableResource.Resource Is deviceResource)
-        If Obj IsNot Nothing Then
-            Obj.Parent.DisplayableObjects.Remove(Obj)
-            Obj.Dispose()
+        Dim deviceDisplayable As IPDisplayableResource = Enumerable.OfType(Of IPDisplayableResource)(ModelDisplayableObject.DisplayableObjects).FirstOrDefault(Function(displayableResource As IPDisplayableResource) displayableResource.Resource Is deviceResource)
+        If deviceDisplayable IsNot Nothing Then
+            deviceDisplayable.Parent.DisplayableObjects.Remove(deviceDisplayable)
+            deviceDisplayable.Dispose()
         End If
 
         ' Only model sub-groups are dropped when they become empty; this group stays even with no
