@@ -948,26 +948,26 @@ Namespace Configuration.IP.SmartSense
         ''' Gets the allowed data source type list for this value.
         ''' </summary>
         Protected Function OnQuerySmartSenseValueDataSourceType() As List(Of PropertyEnumMember)
-            Dim L As List(Of PropertyEnumMember) = New List(Of PropertyEnumMember)()
+            Dim dataSourceTypes As List(Of PropertyEnumMember) = New List(Of PropertyEnumMember)()
 
             ' Any value that is not dynamic, including indices outside every range, is offered
             ' Internal and Program. Dynamic values are offered Resource and Program. Program is
             ' offered to both kinds.
             If Not Me.IsDynamic Then
-                L.Add(New PropertyEnumMember(CInt(SmartSenseValueDataSourceType.Internal), EnumTools.GetEnumMemberDescription(GetType(SmartSenseValueDataSourceType), SmartSenseValueDataSourceType.Internal)))
-                L.Add(New PropertyEnumMember(CInt(SmartSenseValueDataSourceType.Program), EnumTools.GetEnumMemberDescription(GetType(SmartSenseValueDataSourceType), SmartSenseValueDataSourceType.Program)))
+                dataSourceTypes.Add(New PropertyEnumMember(CInt(SmartSenseValueDataSourceType.Internal), EnumTools.GetEnumMemberDescription(GetType(SmartSenseValueDataSourceType), SmartSenseValueDataSourceType.Internal)))
+                dataSourceTypes.Add(New PropertyEnumMember(CInt(SmartSenseValueDataSourceType.Program), EnumTools.GetEnumMemberDescription(GetType(SmartSenseValueDataSourceType), SmartSenseValueDataSourceType.Program)))
             Else
-                L.Add(New PropertyEnumMember(CInt(SmartSenseValueDataSourceType.Resource), EnumTools.GetEnumMemberDescription(GetType(SmartSenseValueDataSourceType), SmartSenseValueDataSourceType.Resource)))
-                L.Add(New PropertyEnumMember(CInt(SmartSenseValueDataSourceType.Program), EnumTools.GetEnumMemberDescription(GetType(SmartSenseValueDataSourceType), SmartSenseValueDataSourceType.Program)))
+                dataSourceTypes.Add(New PropertyEnumMember(CInt(SmartSenseValueDataSourceType.Resource), EnumTools.GetEnumMemberDescription(GetType(SmartSenseValueDataSourceType), SmartSenseValueDataSourceType.Resource)))
+                dataSourceTypes.Add(New PropertyEnumMember(CInt(SmartSenseValueDataSourceType.Program), EnumTools.GetEnumMemberDescription(GetType(SmartSenseValueDataSourceType), SmartSenseValueDataSourceType.Program)))
             End If
-            Return L
+            Return dataSourceTypes
         End Function
 
         ''' <summary>
         ''' Gets the allowed category list for this value.
         ''' </summary>
         Protected Function OnQuerySmartSenseValueCategory() As List(Of PropertyEnumMember)
-            Dim L As List(Of PropertyEnumMember) = New List(Of PropertyEnumMember)()
+            Dim categories As List(Of PropertyEnumMember) = New List(Of PropertyEnumMember)()
             ' With no Category property, Unspecified is used as the current value, so only the
             ' visible categories are listed.
             Dim categoryValue As SmartSenseCategory = If(Me.Category Is Nothing, SmartSenseCategory.Unspecified, Me.Category.Value)
@@ -976,9 +976,9 @@ Namespace Configuration.IP.SmartSense
                 ' The current category stays in the list even when it is hidden. Without it, a
                 ' value already in a hidden category would have no matching entry in the editor
                 ' list.
-                If IsCategoryVisibleToUser(CType(CInt(pair.Key), SmartSenseCategory)) OrElse CInt(categoryValue) = pair.Key Then L.Add(New PropertyEnumMember(pair.Key, pair.Value))
+                If IsCategoryVisibleToUser(CType(CInt(pair.Key), SmartSenseCategory)) OrElse CInt(categoryValue) = pair.Key Then categories.Add(New PropertyEnumMember(pair.Key, pair.Value))
             Next
-            Return L
+            Return categories
         End Function
 
 #End Region
