@@ -37,10 +37,10 @@ Namespace Gfx.Rules
             MyBase.New(owner, xmlNode)
             ' The "valueNames" attribute is separated by '|', and each name gets "/Value"
             ' appended. For example, "Setpoint|Offset" becomes {"Setpoint/Value", "Offset/Value"}.
-            Dim spz() As String = XmlTools.GetAttributeValue("valueNames", xmlNode).Split("|"c)
-            ValueName = New String(spz.Length - 1) {}
-            For i As Integer = 0 To spz.Length - 1
-                ValueName(i) = String.Format("{0}/Value", spz(i))
+            Dim names() As String = XmlTools.GetAttributeValue("valueNames", xmlNode).Split("|"c)
+            ValueName = New String(names.Length - 1) {}
+            For i As Integer = 0 To names.Length - 1
+                ValueName(i) = String.Format("{0}/Value", names(i))
             Next
         End Sub
 
