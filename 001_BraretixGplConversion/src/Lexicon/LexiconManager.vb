@@ -605,7 +605,7 @@ Namespace Lexicon
 
 
         Private Sub TranslatePathText(path As PathInfo, lexicon As Dictionary(Of String, String), info As LexiconConversionDG5TaskInfo, keys As Dictionary(Of String, String))
-            Dim b As Boolean
+            Dim resourceNameFound As Boolean
             ' Lookups use the decoded texts. Replacements are encoded again with
             ' Encoding.DG5.ToText before they go into path.Value. texts keeps the source segments,
             ' so messages show the untranslated path.
@@ -643,7 +643,7 @@ Namespace Lexicon
 
                     info.BindingResourceNamesFound += 1
                     lastId = i - 1
-                    b = True
+                    resourceNameFound = True
                     Exit While
                 End If
                 i -= 1
@@ -651,15 +651,15 @@ Namespace Lexicon
 
             ' Folder segments are looked up with EnvysionTreeFolderKeyFormat. This is the same key
             ' used for gfx data tree folders, so one translation covers both.
-            For i1 As Integer = 0 To lastId
+            For folderIndex As Integer = 0 To lastId
 
-                text = texts(i1)
+                text = texts(folderIndex)
                 Dim key = String.Format(EnvysionTreeFolderKeyFormat, text)
 
                 If lexicon.ContainsKey(key) Then
                     If Not String.IsNullOrEmpty(lexicon.Item(key)) Then
                         path.PathChangedCount += 1
-                        path.Value(i1) = Encoding.DG5.ToText(lexicon.Item(key))
+                        path.Value(folderIndex) = Encoding.DG5.ToText(lexicon.Item(key))
                         info.BindingFolderNamesChanged += 1
                         changed = True
                     Else
@@ -681,7 +681,7 @@ Namespace Lexicon
             info.BindingsChanged += If(changed, 1, 0)
             ' This warning is raised only when ResourceNameShouldPresent is set and the path has
             ' more than one segment.
-            If Not b AndAlso path.Value.Length > 1 AndAlso info.ResourceNameShouldPresent Then
+            If Not resourceNameFound AndAlso path.Value.Length > 1 AndAlso info.ResourceNameShouldPresent Then
                 info.UpdateInfo(
                     "{2}The binding '{0}'{1} doesn't contain resource name defined in lexicons",
                     {String.Join("/", texts), CustomLexiconFormat, "---> "}, 1,
@@ -693,7 +693,7 @@ Namespace Lexicon
             ' segment, or when resource names are not required. So a single segment without a
             ' resource name is dropped only when ResourceNameShouldPresent is True. It is then
             ' neither rewritten nor added to PathInfos.
-            path.BindingPath = (b OrElse path.Value.Length > 1 OrElse Not info.ResourceNameShouldPresent)
+            path.BindingPath = (resourceNameFound OrElse path.Value.Length > 1 OrElse Not info.ResourceNameShouldPresent)
         End Sub
 
 
