@@ -538,22 +538,22 @@ Namespace Lexicon
             ' Floor1/Room2/Temp","x":1}. The second piece is then cut at the next " and gives
             ' Floor1/Room2/Temp.
             For Each keyvalue In GetDataHeaderAndSeparators(file)
-                Dim ss = file.Value.Split(New String() {keyvalue.Key}, StringSplitOptions.None)
+                Dim pieces = file.Value.Split(New String() {keyvalue.Key}, StringSplitOptions.None)
                 Dim bindingCount As Integer = 0
                 ' Piece 0 is the text before the first header and is never a path, so the loop
                 ' starts at 1.
-                For i = 1 To ss.Length - 1
-                    Dim ss2 = ss(i).Split(New String() {keyvalue.Value}, StringSplitOptions.None)
+                For i = 1 To pieces.Length - 1
+                    Dim pieceParts = pieces(i).Split(New String() {keyvalue.Value}, StringSplitOptions.None)
                     ' The path is split on "/" into segments. Example: Floor1/Room2/Temp gives
                     ' three segments.
-                    Dim path As New PathInfo(ss2(0).Split("/"c))
+                    Dim path As New PathInfo(pieceParts(0).Split("/"c))
                     TranslatePathText(path, lexicons, info, resourceKeys)
                     ' Pieces that are not bindings keep their original text. Joining with the same
                     ' header therefore rebuilds them unchanged.
                     If path.BindingPath Then
                         file.PathInfos.Add(path)
-                        ss2(0) = String.Join("/", path.Value)
-                        ss(i) = String.Join(keyvalue.Value, ss2)
+                        pieceParts(0) = String.Join("/", path.Value)
+                        pieces(i) = String.Join(keyvalue.Value, pieceParts)
                         bindingCount += 1
                     End If
                 Next
@@ -563,7 +563,7 @@ Namespace Lexicon
                 ' with no bindings leaves the text as it was.
                 If bindingCount > 0 Then
                     info.BindingsFound += bindingCount
-                    file.Value = String.Join(keyvalue.Key, ss)
+                    file.Value = String.Join(keyvalue.Key, pieces)
                 End If
             Next
             Dim value1 = String.Empty
