@@ -566,11 +566,11 @@ Namespace Lexicon
                     file.Value = String.Join(keyvalue.Key, pieces)
                 End If
             Next
-            Dim value1 = String.Empty
+            Dim translatedText = String.Empty
             ' Custom $[...]$ texts are translated after the binding paths, on the text already
             ' rewritten above.
-            If Me.TryTranslateManualInputs(file.Value, lexicons, info, value1) Then
-                file.Value = value1
+            If Me.TryTranslateManualInputs(file.Value, lexicons, info, translatedText) Then
+                file.Value = translatedText
             End If
 
             ' The summary is reported only when at least one binding or custom lexicon was seen. A
@@ -1805,9 +1805,9 @@ Namespace Lexicon
                 taskInfo = New LexiconConversionTaskGroupInfo(gfx.Description, "Total custom lexicons translated:  {1} on {0}.", LexiconConversionStatus.None, LexiconConversionStatus.Warning)
                 gfx.OpenOnTextMode()
                 For Each xml As FileInfo In gfx.Xmls
-                    Dim value1 = String.Empty
-                    If Me.TryTranslateManualInputs(xml.Value, project.LexiconFileInfo.Lexicon, taskInfo, value1) Then
-                        xml.Value = value1
+                    Dim translatedText = String.Empty
+                    If Me.TryTranslateManualInputs(xml.Value, project.LexiconFileInfo.Lexicon, taskInfo, translatedText) Then
+                        xml.Value = translatedText
                         gfx.Infos.Add(taskInfo)
                     End If
                 Next
