@@ -99,15 +99,15 @@ Namespace Global.Braretix.Gpl.UI.UIPlatforms.IP.SmartSense
 
                ssGroup.DisplayableObjects.Add(devicesGroup)
 
-               Dim ssmct As ISmartSenseModuleComponent = CType(CType(Platform.Application.DevicePlatform, Model.Platforms.IP.IPPlatform).DeviceTemplate.GetComponent(GetType(ISmartSenseModuleComponent)), ISmartSenseModuleComponent)
+               Dim moduleComponent As ISmartSenseModuleComponent = CType(CType(Platform.Application.DevicePlatform, Model.Platforms.IP.IPPlatform).DeviceTemplate.GetComponent(GetType(ISmartSenseModuleComponent)), ISmartSenseModuleComponent)
 
-               If ssmct IsNot Nothing Then
+               If moduleComponent IsNot Nothing Then
                   ' The internal module is created at the component's minimum index and saved each
                   ' time the tree is customized.
-                  If ssmct.HasInternalModule Then
-                     Dim internalModule As SmartSenseModuleResource = CType(Platform.Application.ProjectManager.Project.ResourceManager.CreateInactiveResource(Platform.ResolveSurrogateType(Of SmartSenseModuleResource)(), ssmct.MinimumIndex), SmartSenseModuleResource)
+                  If moduleComponent.HasInternalModule Then
+                     Dim internalModule As SmartSenseModuleResource = CType(Platform.Application.ProjectManager.Project.ResourceManager.CreateInactiveResource(Platform.ResolveSurrogateType(Of SmartSenseModuleResource)(), moduleComponent.MinimumIndex), SmartSenseModuleResource)
 
-                     internalModule.ModelType.Value = CType(ssmct.InternalModelType, SmartSenseModelType)
+                     internalModule.ModelType.Value = CType(moduleComponent.InternalModelType, SmartSenseModelType)
                      internalModule.MacAddress.Value = 0
 
                      internalModule.Save()
@@ -115,8 +115,8 @@ Namespace Global.Braretix.Gpl.UI.UIPlatforms.IP.SmartSense
 
                   ' An internal-only component offers no way to add devices; the internal module
                   ' is then the only device entry.
-                  devicesGroup.SupportsAdd = Not ssmct.InternalOnly
-                  devicesGroup.SupportsAddMultiple = Not ssmct.InternalOnly
+                  devicesGroup.SupportsAdd = Not moduleComponent.InternalOnly
+                  devicesGroup.SupportsAddMultiple = Not moduleComponent.InternalOnly
                End If
 
                Dim configurationsGroup As New IPDisplayableResourceGroup(ssGroup, "Configurations", Platform.ResolveSurrogateType(Of SmartSenseConfigurationResource)(), projectManager.Project.ResourceManager)
