@@ -38,9 +38,7 @@ Namespace Configuration.IP.SmartSense
             Dim crc32 As New Braretix.Shared.Encryption.CRC32()
             Dim contentHash As Byte() = crc32.ComputeHash(contentBytes)
 
-            Dim hash As UInt32 = Braretix.Shared.Tools.BinaryConverter.ToUInt32(contentHash)
-
-            Return hash
+            Return Braretix.Shared.Tools.BinaryConverter.ToUInt32(contentHash)
         End Function
 
 #End Region
