@@ -189,9 +189,7 @@ Public Class IP2MBusDeviceResource
         deviceInfoRequestCreationInfo.Body = Nothing
 
         Dim context = New IP2ResourceConfigurationContext(Me)
-        Dim request = New IP2ConfigurationRequest(deviceInfoRequestCreationInfo, context)
-
-        Return request
+        Return New IP2ConfigurationRequest(deviceInfoRequestCreationInfo, context)
     End Function
 
     ''' <inheritdoc/>
