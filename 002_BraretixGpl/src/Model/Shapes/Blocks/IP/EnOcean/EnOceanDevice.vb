@@ -101,9 +101,7 @@ Public Class EnOceanDevice
 
     Public Overrides ReadOnly Property ExtraInformation As String
         Get
-            Dim t = MyBase.ExtraInformation
-
-            Return t
+            Return MyBase.ExtraInformation
         End Get
     End Property
 
