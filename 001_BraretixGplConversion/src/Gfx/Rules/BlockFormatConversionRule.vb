@@ -143,9 +143,7 @@ Namespace Gfx.Rules
         End Function
 
         Protected Overrides Function ExecuteConversion(ByVal context As ProjectFormatConversionContext, ByVal item As Object) As Boolean
-            Dim executed As Boolean = Tools.Units.ChangeValue(context, item, Me.FormatName, Me.ValueNames, Me, False)
-
-            Return executed
+            Return Tools.Units.ChangeValue(context, item, Me.FormatName, Me.ValueNames, Me, False)
         End Function
 
         ''' <summary>
