@@ -154,10 +154,8 @@ Namespace UI.UIPlatforms.IP.EnOcean
                 Return False
             End If
 
-            Dim deviceResource As EnOceanDeviceResource = CType(resource, EnOceanDeviceResource)
-
             ' Only the DeviceId editor receives the extra controls.
-            If prop Is deviceResource.DeviceId Then
+            If prop Is resource.DeviceId Then
                 ' ... particular editor related to an exiting property. Editors can be found using the helper method ObjectBindingHelper.FindPropertyEditorControl
                 Return True
             End If
