@@ -696,11 +696,11 @@ Namespace Model.Configuration.IP.NLight
                     ' range.
                     Select Case GatewayType.Value
                         Case NLightChannelGatewayType.Local
-                            ZoneId.AddAttribute(New RangeAttribute(1, 3))
+                            ZoneId.AddAttribute(New RangeAttribute(1, MaxNumberOfPortForLocalGateway))
                         Case NLightChannelGatewayType.First
-                            ZoneId.AddAttribute(New RangeAttribute(1, 8))
+                            ZoneId.AddAttribute(New RangeAttribute(1, MaxNumberOfPortForFirstBridge))
                         Case NLightChannelGatewayType.SpecificBridge
-                            ZoneId.AddAttribute(New RangeAttribute(1, 65534))
+                            ZoneId.AddAttribute(New RangeAttribute(1, MaxNumberOfPortForSpecificBridge))
                         Case Else
                             ZoneId.RemoveAttribute(Of RangeAttribute)()
                     End Select
