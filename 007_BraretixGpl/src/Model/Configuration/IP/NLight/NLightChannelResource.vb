@@ -717,16 +717,16 @@ Namespace Model.Configuration.IP.NLight
                     If ChannelMode.Value = NLightChannelMode.Local Then
                         Select Case GatewayType.Value
                             Case NLightChannelGatewayType.Local
-                                ChannelNumber.AddAttribute(New RangeAttribute(1, 16))
+                                ChannelNumber.AddAttribute(New RangeAttribute(1, MaxNumberOfLocalChannelsForLocalGateway))
                             Case NLightChannelGatewayType.First
-                                ChannelNumber.AddAttribute(New RangeAttribute(1, 16))
+                                ChannelNumber.AddAttribute(New RangeAttribute(1, MaxNumberOfLocalChannelsForFirstBridge))
                             Case NLightChannelGatewayType.SpecificBridge
                                 ChannelNumber.RemoveAttribute(Of RangeAttribute)()
                             Case Else
                                 ChannelNumber.RemoveAttribute(Of RangeAttribute)()
                         End Select
                     Else
-                        ChannelNumber.AddAttribute(New RangeAttribute(1, 255))
+                        ChannelNumber.AddAttribute(New RangeAttribute(1, MaxNumberOfGlobalChannels))
                     End If
             End Select
         End Sub
