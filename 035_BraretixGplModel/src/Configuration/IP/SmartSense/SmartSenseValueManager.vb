@@ -467,7 +467,7 @@ Namespace Configuration.IP.SmartSense
                 ' than at the bottom of the range, so recently released indices are not handed out
                 ' again at once. The bound runs past DynamicValueMaximumIndex, so any result above
                 ' it is treated as "nothing free up here" just below.
-                For valueIndex = m_NextValueIndex To 4096 + 1
+                For valueIndex = m_NextValueIndex To DynamicValueMaximumIndex + 1
                     If Not ValueExists(valueIndex) Then
                         Exit For
                     End If
