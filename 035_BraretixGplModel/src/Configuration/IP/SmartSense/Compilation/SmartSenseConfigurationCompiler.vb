@@ -200,7 +200,7 @@ Namespace Configuration.IP.SmartSense.Compilation
 
         Private Sub ValidateMaxModuleSystemDynamicValues(ByVal compilationData As SmartSenseConfigurationCompilationData, ByVal [module] As SmartSenseModuleResource)
             Dim moduleOutput As SmartSenseModuleCompilationOutput = compilationData.Output.ModuleOutputs.GetModuleCompilationOutput([module])
-            Const max As Integer = 190
+            Const max As Integer = SmartSenseModuleCompilationOutput.SystemDynamicValuesMaximumCount
             ' The limit is inclusive: 190 system dynamic values pass and 191 fail. A module with
             ' no compilation output is not checked.
             If moduleOutput IsNot Nothing AndAlso moduleOutput.Values.SystemDynamicValues.Count > max Then
