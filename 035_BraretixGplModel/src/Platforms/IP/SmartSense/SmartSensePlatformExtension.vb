@@ -59,7 +59,7 @@ Namespace Platforms.IP.SmartSense
     Public Overrides Function GetResourceTypeFromObjectIdentifier(identifier As Network.Data.Bacnet.ObjectIdentifier) As Type
       ' Only analog and binary inputs with instances 9000 to 9999 inclusive match: AI 9000 and BI
       ' 9999 do, AI 8999 and AO 9000 do not.
-      If {Network.Data.Bacnet.ObjectType.AnalogInput, Network.Data.Bacnet.ObjectType.BinaryInput}.Contains(identifier.ObjectType) AndAlso identifier.InstanceId >= 9000 AndAlso identifier.InstanceId <= 9999 Then
+      If {Network.Data.Bacnet.ObjectType.AnalogInput, Network.Data.Bacnet.ObjectType.BinaryInput}.Contains(identifier.ObjectType) AndAlso identifier.InstanceId >= SmartSenseObjectResource.MinIdentifier AndAlso identifier.InstanceId <= SmartSenseObjectResource.MaxIdentifier Then
         Return Me.Platform.InheritedTypesSurrogateResolver.Resolve(GetType(SmartSenseObjectResource))
       End If
 
