@@ -185,7 +185,7 @@ Namespace Configuration.IP.SmartSense
             _BuiltInImageEncoders(BuiltInImageEncoderKeyLogo) = logoImageEncoder
 
             Dim customImageEncoder = New SmartSenseImageEncoder(String.Empty)
-            customImageEncoder.TargetImageSize = New Size(260, 200)
+            customImageEncoder.TargetImageSize = New Size(SmartSenseImageEncoder.DefaultTargetImageSizeWidth, SmartSenseImageEncoder.DefaultTargetImageSizeHeight)
             customImageEncoder.ImagePadding = 0
             _BuiltInImageEncoders(BuiltInImageEncoderKeyCustomImage) = customImageEncoder
 
