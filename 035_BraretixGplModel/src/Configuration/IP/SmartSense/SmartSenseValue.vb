@@ -263,7 +263,7 @@ Namespace Configuration.IP.SmartSense
                 ' static system, and 100 to 4096 is dynamic. An index in 10 to 49, a negative
                 ' index or one above 4096 falls in no range. For example, index 42 is neither
                 ' static nor dynamic, so it is neither configurable nor removable by the user.
-                Return Me.Index >= 0 AndAlso Me.Index <= 9
+                Return Me.Index >= SmartSenseValueManager.StaticInternalValueMinimumIndex AndAlso Me.Index <= SmartSenseValueManager.StaticInternalValueMaximumIndex
             End Get
         End Property
 
@@ -274,7 +274,7 @@ Namespace Configuration.IP.SmartSense
             Get
                 ' A static system value is never visible to the user, whatever its category. Index
                 ' 75, for example, always hides.
-                Return Me.Index >= 50 AndAlso Me.Index <= 99
+                Return Me.Index >= SmartSenseValueManager.StaticSystemValueMinimumIndex AndAlso Me.Index <= SmartSenseValueManager.StaticSystemValueMaximumIndex
             End Get
         End Property
 
@@ -293,7 +293,7 @@ Namespace Configuration.IP.SmartSense
         Public ReadOnly Property IsDynamic As Boolean
             Get
                 ' Both bounds are inclusive, so 100 and 4096 are dynamic and 4097 is not.
-                Return Me.Index >= 100 AndAlso Me.Index <= 4096
+                Return Me.Index >= SmartSenseValueManager.DynamicValueMinimumIndex AndAlso Me.Index <= SmartSenseValueManager.DynamicValueMaximumIndex
             End Get
         End Property
 
