@@ -395,7 +395,7 @@ Namespace Configuration.IP.SmartSense
         Dim actionId As Integer
         ' The upper bound is 256, one past the maximum. If no free id is found at or above the
         ' cursor, actionId ends at 256 or 257, and the check below then wraps the search.
-        For actionId = m_NextActionId To 256
+        For actionId = m_NextActionId To MaximumActionId + 1
           If Not CustomActionExists(actionId) Then Exit For
         Next
 
