@@ -52,7 +52,7 @@ Namespace Network.Data.MBus
                     ObjectToRead.Logger.Debug(message)
                     propertyValueRangeChecksFailedItemMessages.AppendLine(message)
 
-                ElseIf ObjectToRead.PrimaryAddress > 250
+                ElseIf ObjectToRead.PrimaryAddress > MBusDeviceResource.MaxPrimaryAddress
 
                     ' Byte parsing already limits the value to 0–255, so this check only rejects
                     ' 251–255.
