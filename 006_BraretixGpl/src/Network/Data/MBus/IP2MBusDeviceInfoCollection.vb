@@ -254,7 +254,7 @@ Public Class IP2MBusDeviceInfoJsonReader
             If Not Byte.TryParse(value, ObjectToRead.PrimaryAddress) Then
                 errorMessage = $"PrimaryAddress value '{value}' is not in valid format!"
 
-            ElseIf ObjectToRead.PrimaryAddress > 250 Then
+            ElseIf ObjectToRead.PrimaryAddress > MBusDeviceResource.MaxPrimaryAddress Then
                 errorMessage = $"PrimaryAddress value '{value}' is not within range!"
             End If
         End If
