@@ -47,7 +47,7 @@ Namespace Model.Configuration.IP.MBus
 
         Public Sub LoadFromNode(templateNode As XmlNode)
             ' A missing PollingPeriod element gives 300.
-            m_PollingPeriod = CInt(XmlTools.GetElementValue("PollingPeriod", templateNode, 300))
+            m_PollingPeriod = CInt(XmlTools.GetElementValue("PollingPeriod", templateNode, MBusDeviceResource.PollingPeriodDefaultValue))
 
             ' Cleared so that reloading replaces the points instead of adding to them.
             Points.Clear()
