@@ -20,7 +20,7 @@ Namespace Model.Compilation.IP2.ByteLight
         ''' </summary>
         Protected Overrides Sub CompileByteLightGroup(compiler As StackBasedCodeCompiler, node As CompilationNode, generationMode As InstructionGenerationMode, port As IPort)
 
-            Dim lightin1host As IP2ByteLightGroup = node.Block
+            Dim block As IP2ByteLightGroup = node.Block
 
             ' When the resource index fails verification, no instructions are emitted for any
             ' port.
@@ -28,57 +28,57 @@ Namespace Model.Compilation.IP2.ByteLight
 
                 ' Turns the resource's ObjectInstance into the zero-based element index used by
                 ' every read and write below, for example instance 5 becomes index 4.
-                Dim index0 As Integer = DirectCast(lightin1host.IndexProperty.Resource, IP2ByteLightGroupResource).ObjectInstance - 1
+                Dim index0 As Integer = DirectCast(block.IndexProperty.Resource, IP2ByteLightGroupResource).ObjectInstance - 1
 
                 ' Any mode other than Write is handled as a read of an output port.
                 Select Case generationMode
                     Case InstructionGenerationMode.WriteValue
                         Select Case True
-                            Case port Is lightin1host.InputInput
+                            Case port Is block.InputInput
                                 ' The index is pushed last, so it sits on top of the stack when
                                 ' the write instruction runs.
                                 compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & index0 & " to specify the index of the element to write.", New IPDataParameter(index0)))
                                 ' Only the Input port uses the priority-aware write. The other
                                 ' inputs use the plain write.
                                 compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PopDeviceWithPriority, "Write the Input value.", New LiteralParameter(198, 2)))
-                            Case port Is lightin1host.PriorityInput
+                            Case port Is block.PriorityInput
                                 ' The priority port emits no code of its own. It only reports an
                                 ' error on the Input port when Input is left unconnected.
-                                If Not lightin1host.IsInputConnected Then
-                                    compiler.Output.AddError(node.Block, Nothing, lightin1host.InputInput, lightin1host.Document, "Input port must also be connected when priority port is connected", ErrorSeverity.Error)
+                                If Not block.IsInputConnected Then
+                                    compiler.Output.AddError(node.Block, Nothing, block.InputInput, block.Document, "Input port must also be connected when priority port is connected", ErrorSeverity.Error)
                                 End If
-                            Case port Is lightin1host.AlarmLowLimitInput
+                            Case port Is block.AlarmLowLimitInput
                                 compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & index0 & " to specify the index of the element to read.", New IPDataParameter(index0)))
                                 compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PopDevice, "Write the AlarmLowLimit Input", New LiteralParameter(290, 2)))
-                            Case port Is lightin1host.AlarmHighLimitInput
+                            Case port Is block.AlarmHighLimitInput
                                 compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & index0 & " to specify the index of the element to read.", New IPDataParameter(index0)))
                                 compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PopDevice, "Write the AlarmHighLimit Input", New LiteralParameter(289, 2)))
-                            Case port Is lightin1host.AlarmDeadbandInput
+                            Case port Is block.AlarmDeadbandInput
                                 compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & index0 & " to specify the index of the element to read.", New IPDataParameter(index0)))
                                 compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PopDevice, "Write the AlarmDeadband Input", New LiteralParameter(291, 2)))
-                            Case port Is lightin1host.TriggerTrendLogInput
+                            Case port Is block.TriggerTrendLogInput
                                 ' The same resource is cast to BacnetIPObjectResource here, so a
                                 ' resource of another type makes DirectCast throw
                                 ' InvalidCastException.
-                                IPCompilation.GenerateTriggerTrendLogInstructions(compiler, node, port, DirectCast(lightin1host.IndexProperty.Resource, BacnetIPObjectResource).GetTrendLogResource)
-                            Case port Is lightin1host.TriggerBroadcastInput
+                                IPCompilation.GenerateTriggerTrendLogInstructions(compiler, node, port, DirectCast(block.IndexProperty.Resource, BacnetIPObjectResource).GetTrendLogResource)
+                            Case port Is block.TriggerBroadcastInput
                                 compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & index0 & " to specify the index of the element to write.", New IPDataParameter(index0)))
                                 compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PopDevice, "Writes the hardware output value broadcast trigger", New LiteralParameter(203, 2)))
-                            Case port Is lightin1host.AlarmInhibitInput
+                            Case port Is block.AlarmInhibitInput
                                 compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & index0 & " to specify the index of the element to write.", New IPDataParameter(index0)))
                                 compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PopDevice, "Writes the bytelight group alarm inhibit value", New LiteralParameter(205, 2)))
                         End Select
                     Case Else
                         Select Case True
-                            Case port Is lightin1host.OutOutput
+                            Case port Is block.OutOutput
                                 compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & index0 & " to specify the index of the element to read.", New IPDataParameter(index0)))
                                 compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the Output value.", New LiteralParameter(198, 2)))
-                            Case port Is lightin1host.NumberOutput
+                            Case port Is block.NumberOutput
                                 ' Number is a compile-time constant built from the block's Index
                                 ' plus one, not the resource instance, and nothing is read from
                                 ' the controller.
-                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & lightin1host.Index + 1 & " to specify the index for the Number output.", New IPDataParameter(lightin1host.Index + 1)))
-                            Case port Is lightin1host.OutOfServiceOutput
+                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & block.Index + 1 & " to specify the index for the Number output.", New IPDataParameter(block.Index + 1)))
+                            Case port Is block.OutOfServiceOutput
                                 ' Each status bit is read as flags shifted right by the bit
                                 ' position and then ANDed with 1. For flags 10 (binary 1010),
                                 ' OutOfService gives (10 >> 3) And 1 = 1.
@@ -88,10 +88,10 @@ Namespace Model.Compilation.IP2.ByteLight
                                 compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.BitShiftRight, "Shift the flags to read the OutOfService"))
                                 compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push 1 to mask the bit.", New IPDataParameter(1)))
                                 compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.BitwiseAnd, "Mask the bit."))
-                            Case port Is lightin1host.ReliabilityOutput
+                            Case port Is block.ReliabilityOutput
                                 compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & index0 & " to specify the index of the element to read.", New IPDataParameter(index0)))
                                 compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the Reliability of the Hardware Output", New LiteralParameter(201, 2)))
-                            Case port Is lightin1host.FaultOutput
+                            Case port Is block.FaultOutput
                                 compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & index0 & " to specify the index of the element to read.", New IPDataParameter(index0)))
                                 compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the StatusFlags of the Hardware Output", New LiteralParameter(199, 2)))
                                 ' Fault is bit 1. With flags 10, (10 >> 1) And 1 = 1.
@@ -99,10 +99,10 @@ Namespace Model.Compilation.IP2.ByteLight
                                 compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.BitShiftRight, "Shift the flags to read the Fault"))
                                 compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push 1 to mask the bit.", New IPDataParameter(1)))
                                 compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.BitwiseAnd, "Mask the bit."))
-                            Case port Is lightin1host.PriorityOutput
+                            Case port Is block.PriorityOutput
                                 compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & index0 & " to specify the index of the element to read.", New IPDataParameter(index0)))
                                 compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the Priority value.", New LiteralParameter(202, 2)))
-                            Case port Is lightin1host.InAlarmOutput
+                            Case port Is block.InAlarmOutput
                                 compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & index0 & " to specify the index of the element to read.", New IPDataParameter(index0)))
                                 compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the StatusFlags of the ByteLight Group", New LiteralParameter(199, 2)))
                                 ' InAlarm is bit 0, so a shift of 0 leaves the flags unchanged and
