@@ -28,7 +28,7 @@ Namespace Model.Compilation.IP2.ByteLight
 
                 ' Turns the resource's ObjectInstance into the zero-based element index used by
                 ' every read and write below, for example instance 5 becomes index 4.
-                Dim index0 As Integer = DirectCast(block.IndexProperty.Resource, IP2ByteLightGroupResource).ObjectInstance - 1
+                Dim elementIndex As Integer = DirectCast(block.IndexProperty.Resource, IP2ByteLightGroupResource).ObjectInstance - 1
 
                 ' Any mode other than Write is handled as a read of an output port.
                 Select Case generationMode
@@ -37,7 +37,7 @@ Namespace Model.Compilation.IP2.ByteLight
                             Case port Is block.InputInput
                                 ' The index is pushed last, so it sits on top of the stack when
                                 ' the write instruction runs.
-                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & index0 & " to specify the index of the element to write.", New IPDataParameter(index0)))
+                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & elementIndex & " to specify the index of the element to write.", New IPDataParameter(elementIndex)))
                                 ' Only the Input port uses the priority-aware write. The other
                                 ' inputs use the plain write.
                                 compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PopDeviceWithPriority, "Write the Input value.", New LiteralParameter(198, 2)))
@@ -48,13 +48,13 @@ Namespace Model.Compilation.IP2.ByteLight
                                     compiler.Output.AddError(node.Block, Nothing, block.InputInput, block.Document, "Input port must also be connected when priority port is connected", ErrorSeverity.Error)
                                 End If
                             Case port Is block.AlarmLowLimitInput
-                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & index0 & " to specify the index of the element to read.", New IPDataParameter(index0)))
+                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & elementIndex & " to specify the index of the element to read.", New IPDataParameter(elementIndex)))
                                 compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PopDevice, "Write the AlarmLowLimit Input", New LiteralParameter(290, 2)))
                             Case port Is block.AlarmHighLimitInput
-                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & index0 & " to specify the index of the element to read.", New IPDataParameter(index0)))
+                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & elementIndex & " to specify the index of the element to read.", New IPDataParameter(elementIndex)))
                                 compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PopDevice, "Write the AlarmHighLimit Input", New LiteralParameter(289, 2)))
                             Case port Is block.AlarmDeadbandInput
-                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & index0 & " to specify the index of the element to read.", New IPDataParameter(index0)))
+                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & elementIndex & " to specify the index of the element to read.", New IPDataParameter(elementIndex)))
                                 compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PopDevice, "Write the AlarmDeadband Input", New LiteralParameter(291, 2)))
                             Case port Is block.TriggerTrendLogInput
                                 ' The same resource is cast to BacnetIPObjectResource here, so a
@@ -62,16 +62,16 @@ Namespace Model.Compilation.IP2.ByteLight
                                 ' InvalidCastException.
                                 IPCompilation.GenerateTriggerTrendLogInstructions(compiler, node, port, DirectCast(block.IndexProperty.Resource, BacnetIPObjectResource).GetTrendLogResource)
                             Case port Is block.TriggerBroadcastInput
-                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & index0 & " to specify the index of the element to write.", New IPDataParameter(index0)))
+                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & elementIndex & " to specify the index of the element to write.", New IPDataParameter(elementIndex)))
                                 compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PopDevice, "Writes the hardware output value broadcast trigger", New LiteralParameter(203, 2)))
                             Case port Is block.AlarmInhibitInput
-                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & index0 & " to specify the index of the element to write.", New IPDataParameter(index0)))
+                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & elementIndex & " to specify the index of the element to write.", New IPDataParameter(elementIndex)))
                                 compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PopDevice, "Writes the bytelight group alarm inhibit value", New LiteralParameter(205, 2)))
                         End Select
                     Case Else
                         Select Case True
                             Case port Is block.OutOutput
-                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & index0 & " to specify the index of the element to read.", New IPDataParameter(index0)))
+                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & elementIndex & " to specify the index of the element to read.", New IPDataParameter(elementIndex)))
                                 compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the Output value.", New LiteralParameter(198, 2)))
                             Case port Is block.NumberOutput
                                 ' Number is a compile-time constant built from the block's Index
@@ -82,17 +82,17 @@ Namespace Model.Compilation.IP2.ByteLight
                                 ' Each status bit is read as flags shifted right by the bit
                                 ' position and then ANDed with 1. For flags 10 (binary 1010),
                                 ' OutOfService gives (10 >> 3) And 1 = 1.
-                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & index0 & " to specify the index of the element to read.", New IPDataParameter(index0)))
+                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & elementIndex & " to specify the index of the element to read.", New IPDataParameter(elementIndex)))
                                 compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the StatusFlags of the Hardware Output", New LiteralParameter(199, 2)))
                                 compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & 3 & " to specify the number of bits to shift.", New IPDataParameter(3)))
                                 compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.BitShiftRight, "Shift the flags to read the OutOfService"))
                                 compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push 1 to mask the bit.", New IPDataParameter(1)))
                                 compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.BitwiseAnd, "Mask the bit."))
                             Case port Is block.ReliabilityOutput
-                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & index0 & " to specify the index of the element to read.", New IPDataParameter(index0)))
+                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & elementIndex & " to specify the index of the element to read.", New IPDataParameter(elementIndex)))
                                 compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the Reliability of the Hardware Output", New LiteralParameter(201, 2)))
                             Case port Is block.FaultOutput
-                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & index0 & " to specify the index of the element to read.", New IPDataParameter(index0)))
+                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & elementIndex & " to specify the index of the element to read.", New IPDataParameter(elementIndex)))
                                 compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the StatusFlags of the Hardware Output", New LiteralParameter(199, 2)))
                                 ' Fault is bit 1. With flags 10, (10 >> 1) And 1 = 1.
                                 compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & 1 & " to specify the number of bits to shift.", New IPDataParameter(1)))
@@ -100,10 +100,10 @@ Namespace Model.Compilation.IP2.ByteLight
                                 compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push 1 to mask the bit.", New IPDataParameter(1)))
                                 compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.BitwiseAnd, "Mask the bit."))
                             Case port Is block.PriorityOutput
-                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & index0 & " to specify the index of the element to read.", New IPDataParameter(index0)))
+                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & elementIndex & " to specify the index of the element to read.", New IPDataParameter(elementIndex)))
                                 compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the Priority value.", New LiteralParameter(202, 2)))
                             Case port Is block.InAlarmOutput
-                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & index0 & " to specify the index of the element to read.", New IPDataParameter(index0)))
+                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & elementIndex & " to specify the index of the element to read.", New IPDataParameter(elementIndex)))
                                 compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the StatusFlags of the ByteLight Group", New LiteralParameter(199, 2)))
                                 ' InAlarm is bit 0, so a shift of 0 leaves the flags unchanged and
                                 ' the mask alone picks the bit. With flags 10 the result is 0.
