@@ -88,10 +88,10 @@ Namespace Global.Braretix.Gpl.UI.UIPlatforms.IP.SmartSense
                projectManager.Project.SuspendChangeNotifications()
             End If
 
-            Dim sscr As SmartSenseCommonResource = SmartSenseCommonResource.GetSmartSenseCommonResource(projectManager.Project.ResourceManager)
+            Dim commonResource As SmartSenseCommonResource = SmartSenseCommonResource.GetSmartSenseCommonResource(projectManager.Project.ResourceManager)
 
-            If sscr IsNot Nothing Then
-               Dim ssGroup As New SmartSenseDisplayableGroup(treeManager, sscr)
+            If commonResource IsNot Nothing Then
+               Dim ssGroup As New SmartSenseDisplayableGroup(treeManager, commonResource)
 
                treeManager.DisplayableObjects.Add(ssGroup)
 
@@ -125,7 +125,7 @@ Namespace Global.Braretix.Gpl.UI.UIPlatforms.IP.SmartSense
 
                ssGroup.DisplayableObjects.Add(configurationsGroup)
 
-               Dim resourcesNode As New PropertyContainerDisplayableObject(ssGroup, sscr, False)
+               Dim resourcesNode As New PropertyContainerDisplayableObject(ssGroup, commonResource, False)
 
                resourcesNode.SetDisplayName("Resources")
                ssGroup.DisplayableObjects.Add(resourcesNode)
@@ -142,9 +142,9 @@ Namespace Global.Braretix.Gpl.UI.UIPlatforms.IP.SmartSense
       Public Overrides Sub OnResourceTreeValidationBegin(treeManager As IPResourceConfigurationManager)
          ' Compiles the shared SmartSense configuration at the start of tree validation; it is
          ' skipped when there is no common resource or no compilation manager.
-         Dim sscr As SmartSenseCommonResource = SmartSenseCommonResource.GetSmartSenseCommonResource(treeManager.Application.ProjectManager.Project.ResourceManager)
-         If sscr IsNot Nothing Then
-            sscr.ConfigurationCompilationManager?.CompileConfiguration()
+         Dim commonResource As SmartSenseCommonResource = SmartSenseCommonResource.GetSmartSenseCommonResource(treeManager.Application.ProjectManager.Project.ResourceManager)
+         If commonResource IsNot Nothing Then
+            commonResource.ConfigurationCompilationManager?.CompileConfiguration()
          End If
       End Sub
 
@@ -156,25 +156,25 @@ Namespace Global.Braretix.Gpl.UI.UIPlatforms.IP.SmartSense
       Private Sub OnAddSmartSenseGroupDefinition(action As DisplayableObjectAction, obj As IDisplayableObject)
          ' The action is attached to a collection group node, so the common resource is read from
          ' that node's parent. Any other parent makes the action do nothing.
-         Dim sscr As SmartSenseCommonResource = Nothing
-         Dim ssgdm As SmartSenseGroupDefinitionManager = Nothing
+         Dim commonResource As SmartSenseCommonResource = Nothing
+         Dim groupDefinitionManager As SmartSenseGroupDefinitionManager = Nothing
          Dim groupDefinition As SmartSenseGroupDefinition = Nothing
 
          If TypeOf (If(obj IsNot Nothing, obj.Parent, Nothing)) Is PropertyContainerDisplayableObject Then
-            sscr = TryCast(CType(obj.Parent, PropertyContainerDisplayableObject).Container, SmartSenseCommonResource)
+            commonResource = TryCast(CType(obj.Parent, PropertyContainerDisplayableObject).Container, SmartSenseCommonResource)
 
-            If sscr IsNot Nothing Then
-               ssgdm = sscr.GroupDefinitionManager
+            If commonResource IsNot Nothing Then
+               groupDefinitionManager = commonResource.GroupDefinitionManager
             End If
          End If
 
-         If ssgdm IsNot Nothing Then
+         If groupDefinitionManager IsNot Nothing Then
             Select Case action.Key
                Case AddSmartSenseLightGroupDefinitionActionKey
-                  groupDefinition = ssgdm.CreateGroupDefinition(GetType(SmartSenseLightGroupDefinition))
+                  groupDefinition = groupDefinitionManager.CreateGroupDefinition(GetType(SmartSenseLightGroupDefinition))
 
                Case AddSmartSenseSunblindGroupDefinitionActionKey
-                  groupDefinition = ssgdm.CreateGroupDefinition(GetType(SmartSenseSunblindGroupDefinition))
+                  groupDefinition = groupDefinitionManager.CreateGroupDefinition(GetType(SmartSenseSunblindGroupDefinition))
 
                ' Every key bound to this handler in SetupSmartSenseCommonResourceObject must have
                ' a case here, or the action throws.
@@ -261,9 +261,9 @@ Namespace Global.Braretix.Gpl.UI.UIPlatforms.IP.SmartSense
       ''' Internal modules cannot be deleted from the tree; all others can.
       ''' </summary>
       Private Sub SetupSmartSenseModuleResourceObject(displayableResource As DisplayableResource)
-         Dim ssmr As SmartSenseModuleResource = CType(displayableResource.Resource, SmartSenseModuleResource)
+         Dim moduleResource As SmartSenseModuleResource = CType(displayableResource.Resource, SmartSenseModuleResource)
 
-         displayableResource.SupportsRemove = Not ssmr.IsInternal
+         displayableResource.SupportsRemove = Not moduleResource.IsInternal
       End Sub
 
       ''' <summary>
@@ -529,27 +529,27 @@ Namespace Global.Braretix.Gpl.UI.UIPlatforms.IP.SmartSense
       ''' <param name="action"> The executing action. </param>
       ''' <param name="obj">    The object on which the action was executed. </param>
       Private Sub OnAddNewSmartSenseValue(action As DisplayableObjectAction, obj As IDisplayableObject)
-         Dim sscr As SmartSenseCommonResource = Nothing
-         Dim ssvm As SmartSenseValueManager = Nothing
+         Dim commonResource As SmartSenseCommonResource = Nothing
+         Dim valueManager As SmartSenseValueManager = Nothing
          Dim value As SmartSenseValue = Nothing
 
          ' As with group definitions, the common resource comes from the parent of the clicked
          ' group node; otherwise nothing is created.
          If TypeOf (If(obj IsNot Nothing, obj.Parent, Nothing)) Is PropertyContainerDisplayableObject Then
-            sscr = TryCast(CType(obj.Parent, PropertyContainerDisplayableObject).Container, SmartSenseCommonResource)
+            commonResource = TryCast(CType(obj.Parent, PropertyContainerDisplayableObject).Container, SmartSenseCommonResource)
 
-            If sscr IsNot Nothing Then
-               ssvm = sscr.ValueManager
+            If commonResource IsNot Nothing Then
+               valueManager = commonResource.ValueManager
             End If
          End If
 
-         If ssvm IsNot Nothing Then
+         If valueManager IsNot Nothing Then
             Select Case action.Key
                Case AddSmartSenseNumericValueActionKey
-                  value = ssvm.CreateValue(SmartSenseValueType.Numeric)
+                  value = valueManager.CreateValue(SmartSenseValueType.Numeric)
 
                Case AddSmartSenseEnumerationValueActionKey
-                  value = ssvm.CreateValue(SmartSenseValueType.Enumeration)
+                  value = valueManager.CreateValue(SmartSenseValueType.Enumeration)
 
                Case Else
                   Throw New NotImplementedException($"Action {action.Key} not implemented yet")
@@ -569,23 +569,23 @@ Namespace Global.Braretix.Gpl.UI.UIPlatforms.IP.SmartSense
       ''' <param name="action"> The executing action. </param>
       ''' <param name="obj">    The object on which the action was executed. </param>
       Private Sub OnAddNewSmartSenseCustomAction(action As DisplayableObjectAction, obj As IDisplayableObject)
-         Dim sscr As SmartSenseCommonResource = Nothing
-         Dim ssvam As SmartSenseCustomActionManager = Nothing
+         Dim commonResource As SmartSenseCommonResource = Nothing
+         Dim customActionManager As SmartSenseCustomActionManager = Nothing
          Dim item As SmartSenseCustomAction = Nothing
 
          If TypeOf (If(obj IsNot Nothing, obj.Parent, Nothing)) Is PropertyContainerDisplayableObject Then
-            sscr = TryCast(CType(obj.Parent, PropertyContainerDisplayableObject).Container, SmartSenseCommonResource)
+            commonResource = TryCast(CType(obj.Parent, PropertyContainerDisplayableObject).Container, SmartSenseCommonResource)
 
-            If sscr IsNot Nothing Then
-               ssvam = sscr.CustomActionManager
+            If commonResource IsNot Nothing Then
+               customActionManager = commonResource.CustomActionManager
             End If
          End If
 
-         If ssvam IsNot Nothing Then
+         If customActionManager IsNot Nothing Then
             Select Case action.Key
                Case AddSmartSenseCustomActionActionKey
                   ' Each new custom action is created with the fixed default name "Custom Action".
-                  item = ssvam.CreateCustomAction("Custom Action")
+                  item = customActionManager.CreateCustomAction("Custom Action")
 
                Case Else
                   Throw New NotImplementedException($"Action {action.Key} not implemented yet")
