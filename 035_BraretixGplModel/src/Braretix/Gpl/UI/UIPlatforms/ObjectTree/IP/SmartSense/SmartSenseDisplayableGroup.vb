@@ -240,8 +240,8 @@ Namespace Global.Braretix.Gpl.UI.UIPlatforms.ObjectTree.IP.SmartSense
             errors.AddRange(m_CompilationErrors) 'messages from compilation
 
             For Each error_ In m_ValidationErrors.Criticals 'errors from validation
-                Dim e_err As SmartSenseError = error_
-                If errors.Criticals.FirstOrDefault(Function(err) err.EntityInError Is e_err.EntityInError) Is Nothing Then
+                Dim critical As SmartSenseError = error_
+                If errors.Criticals.FirstOrDefault(Function(err) err.EntityInError Is critical.EntityInError) Is Nothing Then
                     errors.Add(error_)
                 End If
             Next
