@@ -228,42 +228,42 @@ Namespace UI.UIPlatforms.IP.SmartSense.Default
 
       ' Create 'Main Rolling' group and its add actions
 
-      Dim cgGR As DisplayablePropertyContainerCollectionGroup(Of SmartSenseDisplayComponent) =
+      Dim mainRollingGroup As DisplayablePropertyContainerCollectionGroup(Of SmartSenseDisplayComponent) =
         New DisplayablePropertyContainerCollectionGroup(Of SmartSenseDisplayComponent)(displayableResource,
                                                                                        "Main Rolling",
                                                                                        CType(displayableResource.Resource, SmartSenseAdvancedConfigurationResource).DisplayComponents.Value)
 
-      cgGR.Image = GplApplication.GetApplicationImage("RepeatHS")
+      mainRollingGroup.Image = GplApplication.GetApplicationImage("RepeatHS")
       ' Generic element add is off because each component type has its own add action. Clear is
       ' off so the whole list cannot be emptied in one step, but single elements can still be
       ' removed.
-      cgGR.SupportsElementAdd = False
-      cgGR.SupportsElementRemove = True
-      cgGR.SupportsElementClear = False
+      mainRollingGroup.SupportsElementAdd = False
+      mainRollingGroup.SupportsElementRemove = True
+      mainRollingGroup.SupportsElementClear = False
 
       ' The keys of these actions must match the Case labels in OnAddSmartSenseComponent.
-      cgGR.Actions.Add(New DisplayableObjectAction("AddSmartSenseSpaceTempDisplay",
+      mainRollingGroup.Actions.Add(New DisplayableObjectAction("AddSmartSenseSpaceTempDisplay",
                                                    "Add Space Temperature Display",
                                                    GplApplication.GetApplicationImage("Scene"),
                                                    AddressOf OnAddSmartSenseComponent))
 
-      cgGR.Actions.Add(New DisplayableObjectAction("AddSmartSenseRelativeHumidityDisplay",
+      mainRollingGroup.Actions.Add(New DisplayableObjectAction("AddSmartSenseRelativeHumidityDisplay",
                                                    "Add Relative Humidity Display",
                                                    GplApplication.GetApplicationImage("Scene"),
                                                    AddressOf OnAddSmartSenseComponent))
 
-      cgGR.Actions.Add(New DisplayableObjectAction("AddSmartSenseCO2LevelDisplay",
+      mainRollingGroup.Actions.Add(New DisplayableObjectAction("AddSmartSenseCO2LevelDisplay",
                                                    "Add CO2 Display",
                                                    GplApplication.GetApplicationImage("Scene"),
                                                    AddressOf OnAddSmartSenseComponent))
 
-      cgGR.Actions.Add(New DisplayableObjectAction("AddSmartSenseEnumDisplay",
+      mainRollingGroup.Actions.Add(New DisplayableObjectAction("AddSmartSenseEnumDisplay",
                                                    "Add Enumeration Display",
                                                    GplApplication.GetApplicationImage("Scene"),
                                                    AddressOf OnAddSmartSenseComponent))
 
       ' Add SmartSense sub group to configuration resource object
-      displayableResource.DisplayableObjects.Add(cgGR)
+      displayableResource.DisplayableObjects.Add(mainRollingGroup)
 
       ' ------------------------------------------------------------
 
