@@ -686,7 +686,7 @@ Partial Public Class NLightUIPlatformExtension
 					   Dim templateInfo As NLightDeviceTemplateInfo = CType(template.Load(), NLightDeviceTemplateInfo)
 					   templateInfo.Validate()
 
-					   Dim doIt As Boolean = True
+					   Dim applyTemplate As Boolean = True
 
 					   ' Warning message if one of the devices we are loading the template has points.
 					   Dim deviceHasPoints As List(Of NLightDeviceResource) = devices.FindAll(Function(resource) resource.GetObjects().Count > 0)
@@ -702,12 +702,12 @@ Partial Public Class NLightUIPlatformExtension
 						   sb.AppendLine("Do you wan't to continue?")
 
 						   If MessageBox.Show(sb.ToString(), ApplicationInformation.ApplicationName, MessageBoxButtons.YesNo, MessageBoxIcon.Question) <> DialogResult.Yes Then
-							   doIt = False
+							   applyTemplate = False
 						   End If
 					   End If
 
 					   ' Apply the template to the device.
-					   If doIt Then
+					   If applyTemplate Then
 						   ' When confirmed, or when no device has points, the template is applied
 						   ' to every device in the list, including those without points.
 						   For Each device In devices
