@@ -37,13 +37,13 @@ Namespace Gfx.Rules
             ' both limit conversions.
             Dim targetFormatObject As Object = ObjectTools.GetObjectFromQuery(item, FormatName)
 
-            Dim AI As IBacnetIPAlarmProvider = TryCast(item, IBacnetIPAlarmProvider)
+            Dim alarmProvider As IBacnetIPAlarmProvider = TryCast(item, IBacnetIPAlarmProvider)
 
             ' Items with no alarm property, or with a non-analog alarm, are left untouched and
             ' report False.
-            If ((AI IsNot Nothing) AndAlso (AI.AlarmProperty IsNot Nothing) AndAlso (TypeOf AI.AlarmProperty.Value Is BacnetIPAnalogAlarm)) Then
+            If ((alarmProvider IsNot Nothing) AndAlso (alarmProvider.AlarmProperty IsNot Nothing) AndAlso (TypeOf alarmProvider.AlarmProperty.Value Is BacnetIPAnalogAlarm)) Then
 
-                Dim IpAnalogAlarm As BacnetIPAnalogAlarm = DirectCast(AI.AlarmProperty.Value, BacnetIPAnalogAlarm)
+                Dim IpAnalogAlarm As BacnetIPAnalogAlarm = DirectCast(alarmProvider.AlarmProperty.Value, BacnetIPAnalogAlarm)
 
                 executed = Tools.Units.ChangeValue(context, IpAnalogAlarm.HighLimit, targetFormatObject, {"BaseValue"}, Me, False)
                 ' LowLimit is converted whatever the HighLimit conversion returned; a change to
