@@ -112,13 +112,13 @@ Public Class SmartSenseGroupDefinitionManager
         ' The streaming context may not carry the deserialization context directly, so the
         ' injection monitor is tried next. If neither yields one, no id repair runs and no
         ' snapshot is taken.
-        Dim context2 As DeserializationStreamingContext = TryCast(context.Context, DeserializationStreamingContext)
-        If context2 Is Nothing Then
-            DeserializationStreamingContextInjectionMonitor.TryGetDeserializationStreamingContext(context2)
+        Dim deserializationContext As DeserializationStreamingContext = TryCast(context.Context, DeserializationStreamingContext)
+        If deserializationContext Is Nothing Then
+            DeserializationStreamingContextInjectionMonitor.TryGetDeserializationStreamingContext(deserializationContext)
         End If
 
-        If Not context2 Is Nothing Then
-            context2.RegisterDeserializationProcessCompletedCallback(AddressOf OnDeserializationProcessCompleted)
+        If Not deserializationContext Is Nothing Then
+            deserializationContext.RegisterDeserializationProcessCompletedCallback(AddressOf OnDeserializationProcessCompleted)
         End If
     End Sub
 
