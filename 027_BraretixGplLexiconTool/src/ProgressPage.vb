@@ -137,10 +137,10 @@ Public Class ProgressPage
             Case (e.InfoType And LexiconConversionInfoType.ExcelFileEvent) > 0
                 ' Only the text before the first "||" is logged, and a message without "||" is
                 ' logged whole. Message must not be Nothing here, or Split throws.
-                Dim mytext = e.Message.Split(New String() {"||"}, StringSplitOptions.None)
+                Dim messageParts = e.Message.Split(New String() {"||"}, StringSplitOptions.None)
                 ' InfoType is passed to the status helpers, so its bits are tested against the
                 ' LexiconConversionStatus flags.
-                RichTextWriteLine(GetColor(e.InfoType), "", String.Format("{0}{1}", mytext(0), ""), GetText(e.InfoType), False)
+                RichTextWriteLine(GetColor(e.InfoType), "", String.Format("{0}{1}", messageParts(0), ""), GetText(e.InfoType), False)
             Case (e.InfoType And LexiconConversionInfoType.ConversionFinishEvent) > 0,
                 (e.InfoType And LexiconConversionInfoType.ConversionBeginEvent) > 0,
                 (e.InfoType And LexiconConversionInfoType.TaskEndEvent) > 0,
