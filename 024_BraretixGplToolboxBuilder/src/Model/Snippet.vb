@@ -243,9 +243,9 @@ Namespace Model
         Protected Overrides Sub SetObjectData(ByVal info As SerializationInfo)
             MyBase.SetObjectData(info)
             ' "Icon" is required; SerializationInfo.GetValue throws if the entry is missing.
-            Dim bTempData As Byte() = DirectCast(info.GetValue("Icon", GetType(Byte())), Byte())
+            Dim iconBytes As Byte() = DirectCast(info.GetValue("Icon", GetType(Byte())), Byte())
 
-            Using imageStream As New MemoryStream(bTempData)
+            Using imageStream As New MemoryStream(iconBytes)
                 Using streamImage As Image = Bitmap.FromStream(imageStream)
                     Me.m_Icon = New Bitmap(streamImage)
                 End Using
