@@ -213,8 +213,8 @@ Public Class IP2MBusPoint
         ' Errors from reflection, such as an ambiguous or null name, are swallowed and reported as
         ' "not supported".
         Try
-            Dim property1 = GetType(IP2MBusPoint).GetProperty(propertyName)
-            If (property1 IsNot Nothing) Then
+            Dim propertyInfo = GetType(IP2MBusPoint).GetProperty(propertyName)
+            If (propertyInfo IsNot Nothing) Then
                 Return True
             End If
         Catch ex As Exception
