@@ -405,7 +405,7 @@ Namespace Configuration.IP.SmartSense
             ' During deserialization the stored values are kept. Registration happens later in
             ' InternalSetupGroupDefinition.
             If Not InDeserializationProcess Then
-                Dim m = m_ManualChange
+                Dim previousManualChange = m_ManualChange
 
                 m_ManualChange = True
                 Try
@@ -420,14 +420,14 @@ Namespace Configuration.IP.SmartSense
                         UpdateLightGroupLightModeOperationalState(group)
                     End If
                 Finally
-                    m_ManualChange = m
+                    m_ManualChange = previousManualChange
                 End Try
             End If
         End Sub
 
         Private Sub OnLightGroupRemoved(sender As Object, e As PowerListEventArgs(Of SmartSenseLightGroup))
             If Not InDeserializationProcess Then
-                Dim m = m_ManualChange
+                Dim previousManualChange = m_ManualChange
 
                 m_ManualChange = True
                 Try
@@ -439,7 +439,7 @@ Namespace Configuration.IP.SmartSense
                         UnregisterLightGroupValueHolderEventHandlers(group)
                     End If
                 Finally
-                    m_ManualChange = m
+                    m_ManualChange = previousManualChange
                 End Try
             End If
         End Sub
