@@ -363,13 +363,13 @@ Namespace Configuration.IP.SmartSense
         End Sub
 
         Private Function GetNextLightGroupNameIndex(suggestedGroupNameIndex As Integer) As Integer
-            Dim ret = suggestedGroupNameIndex
+            Dim nextIndex = suggestedGroupNameIndex
 
-            While Not IsLightGroupNameIndexAvailable(ret)
-                ret += 1
+            While Not IsLightGroupNameIndexAvailable(nextIndex)
+                nextIndex += 1
             End While
 
-            Return ret
+            Return nextIndex
         End Function
 
         Private Function IsLightGroupNameIndexAvailable(index As Integer) As Boolean
