@@ -311,9 +311,9 @@ Namespace Configuration.IP.SmartSense
                     ' group's mode takes over.
                     Case globalMode = SmartSenseSunblindMode.ByGroup
                         globalMode = group.SunblindMode.Value
-                    Case globalMode = 0 AndAlso group.SunblindMode.Value = SmartSenseSunblindMode.TranslationRotation90
+                    Case globalMode = SmartSenseSunblindMode.Translation AndAlso group.SunblindMode.Value = SmartSenseSunblindMode.TranslationRotation90
                         globalMode = SmartSenseSunblindMode.TranslationRotation90
-                    Case globalMode = 0 AndAlso group.SunblindMode.Value = SmartSenseSunblindMode.TranslationRotation180
+                    Case globalMode = SmartSenseSunblindMode.Translation AndAlso group.SunblindMode.Value = SmartSenseSunblindMode.TranslationRotation180
                         globalMode = SmartSenseSunblindMode.TranslationRotation180
                     Case globalMode = SmartSenseSunblindMode.TranslationRotation180 AndAlso group.SunblindMode.Value = SmartSenseSunblindMode.TranslationRotation90
                         globalMode = SmartSenseSunblindMode.TranslationRotation90
