@@ -100,7 +100,7 @@ Namespace Global.Braretix.Gpl.UI.UIPlatforms.IP.SmartSense
         frm.Text = $"New {valueHolder.Name.Value} Value"
         frm.Application = Application
         ' A nonzero ValueCategory sets FreezeCategory on the dialog. Zero leaves it unset.
-        frm.FreezeCategory = valueHolder.ValueCategory.Value <> 0
+        frm.FreezeCategory = valueHolder.ValueCategory.Value <> SmartSenseCategory.Unspecified
         frm.Value = value
         Dim dr = frm.ShowDialog()
 
@@ -129,7 +129,7 @@ Namespace Global.Braretix.Gpl.UI.UIPlatforms.IP.SmartSense
       Using frm As New SmartSenseValueConfigurationForm()
         frm.Text = $"Edit {valueHolder.Name.Value} Value"
         frm.Application = Application
-        frm.FreezeCategory = valueHolder.ValueCategory.Value <> 0
+        frm.FreezeCategory = valueHolder.ValueCategory.Value <> SmartSenseCategory.Unspecified
         frm.Value = value
         dr = frm.ShowDialog()
       End Using
