@@ -166,7 +166,7 @@ Public Class LastScreenPage
     ''' included. With no files the value stays 0.
     ''' </summary>
     Private Function GetGroupStatus(group As TaskGroup) As LexiconConversionStatus
-        Dim groupStatus As LexiconConversionStatus = 0
+        Dim groupStatus As LexiconConversionStatus = LexiconConversionStatus.None
         For Each subFile As FileInfo In group.Files
             ' For example, a Warning file plus a Failed file sets both flags. SetResult then shows
             ' FAILED, because Failed is checked first.
