@@ -52,7 +52,7 @@ Public Class ByteLightCompilation
 					' that uses it. Input and Out share literal 198: Input writes it with
 					' priority, Out reads it. Feedback, Broadcast and Alarm Inhibit use plain
 					' WriteProperty.
-					compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PopDeviceWithPriority, "Write the Input value.", New InstructionParameter() {New LiteralParameter(198, 2)}))
+					compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PopDeviceWithPriority, "Write the Input value.", New InstructionParameter() {New LiteralParameter(CInt(ByteLightMemoryElement.ByteLightGroup), 2)}))
 				' The Priority port emits no instructions of its own. If Input is not connected,
 				' an error is reported on the Input port and compilation of this port stops.
 				Case port Is block.PriorityInput
@@ -69,17 +69,17 @@ Public Class ByteLightCompilation
 					IPCompilation.GenerateTriggerTrendLogInstructions(compiler, node, port, CType(block.IndexProperty.Resource, BacnetIPObjectResource).GetTrendLogResource())
               Case port Is block.TriggerBroadcastInput
                   compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & block.Index & " to specify the index of the element to write.", New InstructionParameter() {New IPDataParameter(block.Index)}))
-                  compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PopDevice, "Writes the hardware output value broadcast trigger", New InstructionParameter() {New LiteralParameter(203, 2)}))
+                  compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PopDevice, "Writes the hardware output value broadcast trigger", New InstructionParameter() {New LiteralParameter(CInt(ByteLightMemoryElement.ByteLightGroupTriggerBroadcast), 2)}))
               Case port Is block.AlarmInhibitInput
                   compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & block.Index & " to specify the index of the element to write.", New InstructionParameter() {New IPDataParameter(block.Index)}))
-                  compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PopDevice, "Writes the bytelight group alarm inhibit value", New InstructionParameter() {New LiteralParameter(205, 2)}))
+                  compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PopDevice, "Writes the bytelight group alarm inhibit value", New InstructionParameter() {New LiteralParameter(CInt(ByteLightMemoryElement.ByteLightGroupAlarmInhibit), 2)}))
           End Select
        Else
           Select Case True
               Case port Is block.OutOutput
                   'Add instructions to read the value of this port on the property
                   compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & block.Index & " to specify the index of the element to read.", New InstructionParameter() {New IPDataParameter(block.Index)}))
-                  compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the Output value.", New InstructionParameter() {New LiteralParameter(198, 2)}))
+                  compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the Output value.", New InstructionParameter() {New LiteralParameter(CInt(ByteLightMemoryElement.ByteLightGroup), 2)}))
               Case port Is block.NumberOutput
                   ' The Number output pushes the constant Index + 1 and reads nothing. Because +
                   ' binds tighter than &, Index 5 yields 6 in both the value and the text.
@@ -90,7 +90,7 @@ Public Class ByteLightCompilation
                   ' OutOfService, Fault and InAlarm all read literal 199 and differ only in the
                   ' shift count. Each shifts one bit down to position 0, then ANDs with 1 to get 0
                   ' or 1.
-                  compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the StatusFlags of the Hardware Output", New InstructionParameter() {New LiteralParameter(199, 2)}))
+                  compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the StatusFlags of the Hardware Output", New InstructionParameter() {New LiteralParameter(CInt(ByteLightMemoryElement.ByteLightGroupFlag), 2)}))
                   compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & 3 & " to specify the number of bits to shift.", New InstructionParameter() {New IPDataParameter(3)}))
                   ' Shift by 3. Example: flags 10 (binary 1010) >> 3 = 1, and 1 And 1 = 1.
                   compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.BitShiftRight, "Shift the flags to read the OutOfService", New InstructionParameter() {}))
@@ -100,11 +100,11 @@ Public Class ByteLightCompilation
                   'Add instructions to read the value of this port on the property
                   compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & block.Index & " to specify the index of the element to read.", New InstructionParameter() {New IPDataParameter(block.Index)}))
                   ' Reliability is read as is, with no shift or mask.
-                  compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the Reliability of the Hardware Output", New InstructionParameter() {New LiteralParameter(201, 2)}))
+                  compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the Reliability of the Hardware Output", New InstructionParameter() {New LiteralParameter(CInt(ByteLightMemoryElement.ByteLightGroupReliability), 2)}))
               Case port Is block.FaultOutput
                   'Add instructions to read the value of this port on the property
                   compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & block.Index & " to specify the index of the element to read.", New InstructionParameter() {New IPDataParameter(block.Index)}))
-                  compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the StatusFlags of the Hardware Output", New InstructionParameter() {New LiteralParameter(199, 2)}))
+                  compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the StatusFlags of the Hardware Output", New InstructionParameter() {New LiteralParameter(CInt(ByteLightMemoryElement.ByteLightGroupFlag), 2)}))
                   compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & 1 & " to specify the number of bits to shift.", New InstructionParameter() {New IPDataParameter(1)}))
                   ' Shift by 1. Example: flags 10 >> 1 = 5 (binary 101), and 5 And 1 = 1.
                   compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.BitShiftRight, "Shift the flags to read the Fault", New InstructionParameter() {}))
@@ -113,11 +113,11 @@ Public Class ByteLightCompilation
               Case port Is block.PriorityOutput
                   compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & block.Index & " to specify the index of the element to read.", New InstructionParameter() {New IPDataParameter(block.Index)}))
                   ' Priority is read from literal 202, which is separate from the 198 value.
-                  compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the Priority value.", New InstructionParameter() {New LiteralParameter(202, 2)}))
+                  compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the Priority value.", New InstructionParameter() {New LiteralParameter(CInt(ByteLightMemoryElement.ByteLightGroupPriorityOverride), 2)}))
               Case port Is block.InAlarmOutput
                   'Add instructions to read the value of this port on the property
                   compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & block.Index & " to specify the index of the element to read.", New InstructionParameter() {New IPDataParameter(block.Index)}))
-                  compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the StatusFlags of the ByteLight Group", New InstructionParameter() {New LiteralParameter(199, 2)}))
+                  compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the StatusFlags of the ByteLight Group", New InstructionParameter() {New LiteralParameter(CInt(ByteLightMemoryElement.ByteLightGroupFlag), 2)}))
                   compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & 0 & " to specify the number of bits to shift.", New InstructionParameter() {New IPDataParameter(0)}))
                   ' Shift by 0 leaves the flags unchanged, so only the mask acts. Example: 10 And
                   ' 1 = 0.
