@@ -40,7 +40,7 @@ Namespace Model.Compilation.IP2.ByteLight
                                 compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & elementIndex & " to specify the index of the element to write.", New IPDataParameter(elementIndex)))
                                 ' Only the Input port uses the priority-aware write. The other
                                 ' inputs use the plain write.
-                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PopDeviceWithPriority, "Write the Input value.", New LiteralParameter(198, 2)))
+                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PopDeviceWithPriority, "Write the Input value.", New LiteralParameter(CInt(ByteLightMemoryElement.ByteLightGroup), 2)))
                             Case port Is block.PriorityInput
                                 ' The priority port emits no code of its own. It only reports an
                                 ' error on the Input port when Input is left unconnected.
@@ -49,13 +49,13 @@ Namespace Model.Compilation.IP2.ByteLight
                                 End If
                             Case port Is block.AlarmLowLimitInput
                                 compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & elementIndex & " to specify the index of the element to read.", New IPDataParameter(elementIndex)))
-                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PopDevice, "Write the AlarmLowLimit Input", New LiteralParameter(290, 2)))
+                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PopDevice, "Write the AlarmLowLimit Input", New LiteralParameter(CInt(IP2ByteLightMemoryElement.ByteLightGroupAlarmValueLowLimit), 2)))
                             Case port Is block.AlarmHighLimitInput
                                 compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & elementIndex & " to specify the index of the element to read.", New IPDataParameter(elementIndex)))
-                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PopDevice, "Write the AlarmHighLimit Input", New LiteralParameter(289, 2)))
+                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PopDevice, "Write the AlarmHighLimit Input", New LiteralParameter(CInt(IP2ByteLightMemoryElement.ByteLightGroupAlarmValueHighLimit), 2)))
                             Case port Is block.AlarmDeadbandInput
                                 compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & elementIndex & " to specify the index of the element to read.", New IPDataParameter(elementIndex)))
-                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PopDevice, "Write the AlarmDeadband Input", New LiteralParameter(291, 2)))
+                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PopDevice, "Write the AlarmDeadband Input", New LiteralParameter(CInt(IP2ByteLightMemoryElement.ByteLightGroupAlarmValueDeadband), 2)))
                             Case port Is block.TriggerTrendLogInput
                                 ' The same resource is cast to BacnetIPObjectResource here, so a
                                 ' resource of another type makes DirectCast throw
@@ -63,16 +63,16 @@ Namespace Model.Compilation.IP2.ByteLight
                                 IPCompilation.GenerateTriggerTrendLogInstructions(compiler, node, port, DirectCast(block.IndexProperty.Resource, BacnetIPObjectResource).GetTrendLogResource)
                             Case port Is block.TriggerBroadcastInput
                                 compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & elementIndex & " to specify the index of the element to write.", New IPDataParameter(elementIndex)))
-                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PopDevice, "Writes the hardware output value broadcast trigger", New LiteralParameter(203, 2)))
+                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PopDevice, "Writes the hardware output value broadcast trigger", New LiteralParameter(CInt(ByteLightMemoryElement.ByteLightGroupTriggerBroadcast), 2)))
                             Case port Is block.AlarmInhibitInput
                                 compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & elementIndex & " to specify the index of the element to write.", New IPDataParameter(elementIndex)))
-                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PopDevice, "Writes the bytelight group alarm inhibit value", New LiteralParameter(205, 2)))
+                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PopDevice, "Writes the bytelight group alarm inhibit value", New LiteralParameter(CInt(ByteLightMemoryElement.ByteLightGroupAlarmInhibit), 2)))
                         End Select
                     Case Else
                         Select Case True
                             Case port Is block.OutOutput
                                 compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & elementIndex & " to specify the index of the element to read.", New IPDataParameter(elementIndex)))
-                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the Output value.", New LiteralParameter(198, 2)))
+                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the Output value.", New LiteralParameter(CInt(ByteLightMemoryElement.ByteLightGroup), 2)))
                             Case port Is block.NumberOutput
                                 ' Number is a compile-time constant built from the block's Index
                                 ' plus one, not the resource instance, and nothing is read from
@@ -83,17 +83,17 @@ Namespace Model.Compilation.IP2.ByteLight
                                 ' position and then ANDed with 1. For flags 10 (binary 1010),
                                 ' OutOfService gives (10 >> 3) And 1 = 1.
                                 compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & elementIndex & " to specify the index of the element to read.", New IPDataParameter(elementIndex)))
-                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the StatusFlags of the Hardware Output", New LiteralParameter(199, 2)))
+                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the StatusFlags of the Hardware Output", New LiteralParameter(CInt(ByteLightMemoryElement.ByteLightGroupFlag), 2)))
                                 compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & 3 & " to specify the number of bits to shift.", New IPDataParameter(3)))
                                 compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.BitShiftRight, "Shift the flags to read the OutOfService"))
                                 compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push 1 to mask the bit.", New IPDataParameter(1)))
                                 compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.BitwiseAnd, "Mask the bit."))
                             Case port Is block.ReliabilityOutput
                                 compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & elementIndex & " to specify the index of the element to read.", New IPDataParameter(elementIndex)))
-                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the Reliability of the Hardware Output", New LiteralParameter(201, 2)))
+                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the Reliability of the Hardware Output", New LiteralParameter(CInt(ByteLightMemoryElement.ByteLightGroupReliability), 2)))
                             Case port Is block.FaultOutput
                                 compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & elementIndex & " to specify the index of the element to read.", New IPDataParameter(elementIndex)))
-                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the StatusFlags of the Hardware Output", New LiteralParameter(199, 2)))
+                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the StatusFlags of the Hardware Output", New LiteralParameter(CInt(ByteLightMemoryElement.ByteLightGroupFlag), 2)))
                                 ' Fault is bit 1. With flags 10, (10 >> 1) And 1 = 1.
                                 compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & 1 & " to specify the number of bits to shift.", New IPDataParameter(1)))
                                 compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.BitShiftRight, "Shift the flags to read the Fault"))
@@ -101,10 +101,10 @@ Namespace Model.Compilation.IP2.ByteLight
                                 compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.BitwiseAnd, "Mask the bit."))
                             Case port Is block.PriorityOutput
                                 compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & elementIndex & " to specify the index of the element to read.", New IPDataParameter(elementIndex)))
-                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the Priority value.", New LiteralParameter(202, 2)))
+                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the Priority value.", New LiteralParameter(CInt(ByteLightMemoryElement.ByteLightGroupPriorityOverride), 2)))
                             Case port Is block.InAlarmOutput
                                 compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & elementIndex & " to specify the index of the element to read.", New IPDataParameter(elementIndex)))
-                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the StatusFlags of the ByteLight Group", New LiteralParameter(199, 2)))
+                                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the StatusFlags of the ByteLight Group", New LiteralParameter(CInt(ByteLightMemoryElement.ByteLightGroupFlag), 2)))
                                 ' InAlarm is bit 0, so a shift of 0 leaves the flags unchanged and
                                 ' the mask alone picks the bit. With flags 10 the result is 0.
                                 compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & 0 & " to specify the number of bits to shift.", New IPDataParameter(0)))
