@@ -45,12 +45,12 @@ Namespace Model.Compilation.IP.EnOcean
                         compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PUSH, String.Format("Push {0} to specify the index of the element to read.", resource.Index),
                                               New IPDataParameter(resource.Index << 16)))
                         compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the port RSSI value.",
-                                              New LiteralParameter(456, 2)))
+                                              New LiteralParameter(CInt(EnOceanMemoryElement.EnOceanDeviceRSSI), 2)))
                     ElseIf port.Name.EndsWith("Update") Then
                         compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PUSH, String.Format("Push {0} to specify the index of the element to read.", resource.Index),
                                               New IPDataParameter(resource.Index << 16)))
                         compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the port Update value.",
-                                              New LiteralParameter(128, 2)))
+                                              New LiteralParameter(CInt(EnOceanMemoryElement.EnOceanDeviceValueUpdate), 2)))
                     Else
                         Dim point As EnOceanPoint = resource.Points.Value.FirstOrDefault(Function(p) p.Name.Value = portName)
                         ' The point id fills the lower 16 bits, so it must stay below 65536 to
@@ -60,7 +60,7 @@ Namespace Model.Compilation.IP.EnOcean
                                               New IPDataParameter(pointId)))
 
                         compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, String.Format("Read the value of EnOcean Point {0}", point.Name.Value),
-                                              New LiteralParameter(21, 2)))
+                                              New LiteralParameter(CInt(EnOceanMemoryElement.EnOceanPointValue), 2)))
                     End If
 
                 End If
