@@ -52,23 +52,23 @@ Public Class SmartSenseCompilation
                     ' Value index 0 addresses the module itself, so module 2 gives 131072.
                     Dim iIdentifier = EncodeModuleValueIdentifier(oSmartSenseModule.Index, 0)
                     compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushData, "Push " & iIdentifier & " to specify the index of the SmartSense module (Shifted by 16 bits).", New IPDataParameter(iIdentifier)))
-                    compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.WriteResourceProperty, "Write the SmartSense Enable.", New LiteralParameter(269, 2)))
+                    compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.WriteResourceProperty, "Write the SmartSense Enable.", New LiteralParameter(CInt(SmartSenseMemoryElement.SmartSenseEnable), 2)))
                     Return
 
                 Case oSmartSenseModule.IsAlarmInputPort(port) AndAlso oSmartSenseObjectResource IsNot Nothing
                     compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushData, "Push " & oSmartSenseObjectResource.Index & " to specify the index of the SmartSense input.", New IPDataParameter(oSmartSenseObjectResource.Index)))
-                    compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.WriteResourceProperty, "Write the AlarmSetpoint of the SmartSense Input", New LiteralParameter(264, 2)))
+                    compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.WriteResourceProperty, "Write the AlarmSetpoint of the SmartSense Input", New LiteralParameter(CInt(SmartSenseMemoryElement.SmartSenseInputAlarmValue), 2)))
                     Return
 
                 Case oSmartSenseModule.IsAlarmInhibitInputPort(port) AndAlso oSmartSenseObjectResource IsNot Nothing
                     compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushData, "Push " & oSmartSenseObjectResource.Index & " to specify the index of the SmartSense input.", New IPDataParameter(oSmartSenseObjectResource.Index)))
-                    compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.WriteResourceProperty, "Writes the AlarmInhibit of the SmartSense Input", New LiteralParameter(265, 2)))
+                    compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.WriteResourceProperty, "Writes the AlarmInhibit of the SmartSense Input", New LiteralParameter(CInt(SmartSenseMemoryElement.SmartSenseInputAlarmInhibit), 2)))
                     Return
 
                 Case oSmartSenseModule.IsValueInputPort(port) AndAlso oSmartSenseValue IsNot Nothing
                     Dim iIdentifier = EncodeModuleValueIdentifier(oSmartSenseModule.Index, oSmartSenseValue.Index)
                     compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushData, "Push " & iIdentifier & " to specify the SmartSense module and value.", New IPDataParameter(iIdentifier)))
-                    compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.WriteResourceProperty, "Write the value of the SmartSense value.", New LiteralParameter(267, 2)))
+                    compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.WriteResourceProperty, "Write the value of the SmartSense value.", New LiteralParameter(CInt(SmartSenseMemoryElement.SmartSenseValue), 2)))
                     Return
 
                 Case port Is oSmartSenseModule.ElevationInput
@@ -76,7 +76,7 @@ Public Class SmartSenseCompilation
                     ' value inputs. Module 1 gives 65536 + 8 = 65544.
                     Dim iIdentifier = EncodeModuleValueIdentifier(oSmartSenseModule.Index, 8)
                     compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushData, "Push " & iIdentifier & " to specify the SmartSense module and value.", New IPDataParameter(iIdentifier)))
-                    compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.WriteResourceProperty, "Write the value of the SmartSense value.", New LiteralParameter(267, 2)))
+                    compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.WriteResourceProperty, "Write the value of the SmartSense value.", New LiteralParameter(CInt(SmartSenseMemoryElement.SmartSenseValue), 2)))
                     Return
 
             End Select
@@ -85,17 +85,17 @@ Public Class SmartSenseCompilation
 
                 Case oSmartSenseModule.IsOutputPort(port) AndAlso oSmartSenseObjectResource IsNot Nothing
                     compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushData, "Push " & oSmartSenseObjectResource.Index & " to specify the index of the SmartSense input.", New IPDataParameter(oSmartSenseObjectResource.Index)))
-                    compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.ReadResourceProperty, "Read the value of the SmartSense Input.", New LiteralParameter(260, 2)))
+                    compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.ReadResourceProperty, "Read the value of the SmartSense Input.", New LiteralParameter(CInt(SmartSenseMemoryElement.SmartSenseInput), 2)))
                     Return
 
                 Case oSmartSenseModule.IsReliabilityOutputPort(port) AndAlso oSmartSenseObjectResource IsNot Nothing
                     compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushData, "Push " & oSmartSenseObjectResource.Index & " to specify the index of the SmartSense input.", New IPDataParameter(oSmartSenseObjectResource.Index)))
-                    compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.ReadResourceProperty, "Read the Reliability of the SmartSense Input", New LiteralParameter(263, 2)))
+                    compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.ReadResourceProperty, "Read the Reliability of the SmartSense Input", New LiteralParameter(CInt(SmartSenseMemoryElement.SmartSenseInputReliability), 2)))
                     Return
 
                 Case oSmartSenseModule.IsOutOfServiceOutputPort(port) AndAlso oSmartSenseObjectResource IsNot Nothing
                     compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushData, "Push " & oSmartSenseObjectResource.Index & " to specify the index of the SmartSense input.", New IPDataParameter(oSmartSenseObjectResource.Index)))
-                    compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.ReadResourceProperty, "Read the StatusFlags of the SmartSense Input", New LiteralParameter(261, 2)))
+                    compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.ReadResourceProperty, "Read the StatusFlags of the SmartSense Input", New LiteralParameter(CInt(SmartSenseMemoryElement.SmartSenseInputFlag), 2)))
                     ' Each status case reads the flags, shifts right and masks with 1, leaving a
                     ' single bit as 0 or 1. Here it is bit 3: flags 10 (binary 1010) shifted by 3
                     ' give 1, and 1 And 1 is 1.
@@ -108,7 +108,7 @@ Public Class SmartSenseCompilation
 
                 Case oSmartSenseModule.IsFaultOutputPort(port) AndAlso oSmartSenseObjectResource IsNot Nothing
                     compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushData, "Push " & oSmartSenseObjectResource.Index & " to specify the index of the SmartSense input.", New IPDataParameter(oSmartSenseObjectResource.Index)))
-                    compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.ReadResourceProperty, "Read the StatusFlags of the SmartSense Input", New LiteralParameter(261, 2)))
+                    compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.ReadResourceProperty, "Read the StatusFlags of the SmartSense Input", New LiteralParameter(CInt(SmartSenseMemoryElement.SmartSenseInputFlag), 2)))
                     ' This case reads bit 1 of the status flags.
                     compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushData, "Push " & 1 & " to specify the number of bits to shift.", New IPDataParameter(1)))
                     compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.BitShiftRight, "Shift the flags to read the Fault"))
@@ -118,7 +118,7 @@ Public Class SmartSenseCompilation
 
                 Case oSmartSenseModule.IsInAlarmOutputPort(port) AndAlso oSmartSenseObjectResource IsNot Nothing
                     compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushData, "Push " & oSmartSenseObjectResource.Index & " to specify the index of the SmartSense input.", New IPDataParameter(oSmartSenseObjectResource.Index)))
-                    compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.ReadResourceProperty, "Read the StatusFlags of the SmartSense Input", New LiteralParameter(261, 2)))
+                    compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.ReadResourceProperty, "Read the StatusFlags of the SmartSense Input", New LiteralParameter(CInt(SmartSenseMemoryElement.SmartSenseInputFlag), 2)))
                     ' A shift of 0 leaves the flags as read, so the mask picks bit 0 with the same
                     ' instruction sequence as the other status cases.
                     compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushData, "Push " & 0 & " to specify the number of bits to shift.", New IPDataParameter(0)))
@@ -130,19 +130,19 @@ Public Class SmartSenseCompilation
                 Case oSmartSenseModule.IsValueOutputPort(port) AndAlso oSmartSenseValue IsNot Nothing
                     Dim iIdentifier = EncodeModuleValueIdentifier(oSmartSenseModule.Index, oSmartSenseValue.Index)
                     compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushData, "Push " & iIdentifier & " to specify the SmartSense module and value.", New IPDataParameter(iIdentifier)))
-                    compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.ReadResourceProperty, "Read the value of the SmartSense value", New LiteralParameter(267, 2)))
+                    compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.ReadResourceProperty, "Read the value of the SmartSense value", New LiteralParameter(CInt(SmartSenseMemoryElement.SmartSenseValue), 2)))
                     Return
 
                 Case oSmartSenseModule.IsValueUpdateOutputPort(port) AndAlso oSmartSenseValue IsNot Nothing
                     Dim iIdentifier = EncodeModuleValueIdentifier(oSmartSenseModule.Index, oSmartSenseValue.Index)
                     compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushData, "Push " & iIdentifier & " to specify the SmartSense module and value.", New IPDataParameter(iIdentifier)))
-                    compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.ReadResourceProperty, "Read the Update of the SmartSense value", New LiteralParameter(268, 2)))
+                    compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.ReadResourceProperty, "Read the Update of the SmartSense value", New LiteralParameter(CInt(SmartSenseMemoryElement.SmartSenseValueUpdate), 2)))
                     Return
                 Case port Is oSmartSenseModule.ReliabilityOutput
                     ' Module-level reads push the module number Index + 1, not the encoded
                     ' identifier, so index 0 pushes 1.
                     compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushData, "Push " & (oSmartSenseModule.Index + 1) & " to specify the SmartSense module Number.", New IPDataParameter(oSmartSenseModule.Index + 1)))
-                    compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.ReadResourceProperty, "Read the Reliability of the SmartSense module", New LiteralParameter(295, 2)))
+                    compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.ReadResourceProperty, "Read the Reliability of the SmartSense module", New LiteralParameter(CInt(SmartSenseMemoryElement.SmartSenseReliability), 2)))
                     Return
                 Case port Is oSmartSenseModule.NumberOutput
                     compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushData, "Push " & (oSmartSenseModule.Index + 1) & " to specify the SmartSense module Number.", New IPDataParameter(oSmartSenseModule.Index + 1)))
