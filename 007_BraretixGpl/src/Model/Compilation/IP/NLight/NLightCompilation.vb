@@ -53,7 +53,7 @@ Public Class NLightCompilation
                 compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & objectIndex & " to specify the index of the element to write.", New IPDataParameter(objectIndex)))
 
                 'write the element
-                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PopDevice, "Write the value of NLight object " & objectName, New LiteralParameter(228, 2)))
+                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PopDevice, "Write the value of NLight object " & objectName, New LiteralParameter(CInt(NLightMemoryElement.NLightDeviceObjectValue), 2)))
 
             Else
                 ' Select Case True runs the first case whose condition is true. NumberOutput is
@@ -74,7 +74,7 @@ Public Class NLightCompilation
                         compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & objectIndex & " to specify the index of the element to read.", New IPDataParameter(objectIndex)))
 
                         ' Read the Status Flags
-                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the StatusFlags of NLight object " & objectName, New LiteralParameter(230, 2)))
+                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the StatusFlags of NLight object " & objectName, New LiteralParameter(CInt(NLightMemoryElement.NLightDeviceObjectStatusFlags), 2)))
                         ' Shift by 3 bits (right)
                         compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push 3 to specify the number of bits to shift.", New IPDataParameter(3)))
                         compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.BitShiftRight, "Shift the flags to read the Fault"))
@@ -89,7 +89,7 @@ Public Class NLightCompilation
                         compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & objectIndex & " to specify the index of the element to read.", New IPDataParameter(objectIndex)))
 
                         ' Read the Status Flags
-                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the StatusFlags of NLight object " & objectName, New LiteralParameter(230, 2)))
+                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the StatusFlags of NLight object " & objectName, New LiteralParameter(CInt(NLightMemoryElement.NLightDeviceObjectStatusFlags), 2)))
                         ' Shift by 1 bit (right)
                         compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push 1 to specify the number of bits to shift.", New IPDataParameter(1)))
                         compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.BitShiftRight, "Shift the flags to read the Fault"))
@@ -100,19 +100,19 @@ Public Class NLightCompilation
                         compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & objectIndex & " to specify the index of the element to read.", New IPDataParameter(objectIndex)))
 
                         'read the element
-                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the Reliability of NLight object " & objectName, New LiteralParameter(231, 2)))
+                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the Reliability of NLight object " & objectName, New LiteralParameter(CInt(NLightMemoryElement.NLightDeviceObjectReliability), 2)))
                     Case port.Name.EndsWith("Update")
                         'Push the Index 
                         compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & objectIndex & " to specify the index of the element to read.", New IPDataParameter(objectIndex)))
 
                         'read the element
-                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the Update of NLight object " & objectName, New LiteralParameter(232, 2)))
+                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the Update of NLight object " & objectName, New LiteralParameter(CInt(NLightMemoryElement.NLightDeviceObjectUpdateReceived), 2)))
                     Case Else
                         'Push the Index 
                         compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & objectIndex & " to specify the index of the element to read.", New IPDataParameter(objectIndex)))
 
                         'read the element
-                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the value of NLight object " & objectName, New LiteralParameter(228, 2)))
+                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the value of NLight object " & objectName, New LiteralParameter(CInt(NLightMemoryElement.NLightDeviceObjectValue), 2)))
                 End Select
             End If
         End If
@@ -138,7 +138,7 @@ Public Class NLightCompilation
                 compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & objectIndex & " to specify the index of the element to write.", New IPDataParameter(objectIndex)))
 
                 'write the element
-                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PopDevice, "Write the value of NLight object " & objectName, New LiteralParameter(240, 2)))
+                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PopDevice, "Write the value of NLight object " & objectName, New LiteralParameter(CInt(NLightMemoryElement.NLightProfileObjectValue), 2)))
             Else
                 ' The cases are tested in order and the first match wins.
                 Select Case True
@@ -151,7 +151,7 @@ Public Class NLightCompilation
                         compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & objectIndex & " to specify the index of the element to read.", New IPDataParameter(objectIndex)))
 
                         ' Read the Status Flags
-                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the StatusFlags of NLight object " & objectName, New LiteralParameter(242, 2)))
+                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the StatusFlags of NLight object " & objectName, New LiteralParameter(CInt(NLightMemoryElement.NLightProfileObjectStatusFlags), 2)))
                         ' Shift by 3 bits (right)
                         compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push 3 to specify the number of bits to shift.", New IPDataParameter(3)))
                         compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.BitShiftRight, "Shift the flags to read the Fault"))
@@ -163,7 +163,7 @@ Public Class NLightCompilation
                         compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & objectIndex & " to specify the index of the element to read.", New IPDataParameter(objectIndex)))
 
                         ' Read the Status Flags
-                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the StatusFlags of NLight object " & objectName, New LiteralParameter(242, 2)))
+                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the StatusFlags of NLight object " & objectName, New LiteralParameter(CInt(NLightMemoryElement.NLightProfileObjectStatusFlags), 2)))
                         ' Shift by 1 bit (right)
                         compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push 1 to specify the number of bits to shift.", New IPDataParameter(1)))
                         compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.BitShiftRight, "Shift the flags to read the Fault"))
@@ -174,19 +174,19 @@ Public Class NLightCompilation
                         compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & objectIndex & " to specify the index of the element to read.", New IPDataParameter(objectIndex)))
 
                         'read the element
-                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the Reliability of NLight object " & objectName, New LiteralParameter(243, 2)))
+                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the Reliability of NLight object " & objectName, New LiteralParameter(CInt(NLightMemoryElement.NLightProfileObjectReliability), 2)))
                     Case port.Name.EndsWith("Update")
                         'Push the Index 
                         compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & objectIndex & " to specify the index of the element to read.", New IPDataParameter(objectIndex)))
 
                         'read the element
-                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the Update of NLight object " & objectName, New LiteralParameter(244, 2)))
+                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the Update of NLight object " & objectName, New LiteralParameter(CInt(NLightMemoryElement.NLightProfileObjectUpdateReceived), 2)))
                     Case Else
                         'Push the Index 
                         compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & objectIndex & " to specify the index of the element to read.", New IPDataParameter(objectIndex)))
 
                         'read the element
-                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the value of NLight object " & objectName, New LiteralParameter(240, 2)))
+                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the value of NLight object " & objectName, New LiteralParameter(CInt(NLightMemoryElement.NLightProfileObjectValue), 2)))
                 End Select
             End If
         End If
@@ -212,7 +212,7 @@ Public Class NLightCompilation
                 compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & objectIndex & " to specify the index of the element to write.", New IPDataParameter(objectIndex)))
 
                 'write the element
-                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PopDevice, "Write the value of NLight object " & objectName, New LiteralParameter(283, 2)))
+                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PopDevice, "Write the value of NLight object " & objectName, New LiteralParameter(CInt(NLightMemoryElement.NLightChannelObjectValue), 2)))
             Else
                 ' The cases are tested in order and the first match wins.
                 Select Case True
@@ -225,7 +225,7 @@ Public Class NLightCompilation
                         compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & objectIndex & " to specify the index of the element to read.", New IPDataParameter(objectIndex)))
 
                         ' Read the Status Flags
-                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the StatusFlags of NLight object " & objectName, New LiteralParameter(285, 2)))
+                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the StatusFlags of NLight object " & objectName, New LiteralParameter(CInt(NLightMemoryElement.NLightChannelObjectStatusFlags), 2)))
                         ' Shift by 3 bits (right)
                         compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push 3 to specify the number of bits to shift.", New IPDataParameter(3)))
                         compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.BitShiftRight, "Shift the flags to read the Fault"))
@@ -237,7 +237,7 @@ Public Class NLightCompilation
                         compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & objectIndex & " to specify the index of the element to read.", New IPDataParameter(objectIndex)))
 
                         ' Read the Status Flags
-                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the StatusFlags of NLight object " & objectName, New LiteralParameter(285, 2)))
+                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the StatusFlags of NLight object " & objectName, New LiteralParameter(CInt(NLightMemoryElement.NLightChannelObjectStatusFlags), 2)))
                         ' Shift by 1 bit (right)
                         compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push 1 to specify the number of bits to shift.", New IPDataParameter(1)))
                         compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.BitShiftRight, "Shift the flags to read the Fault"))
@@ -248,19 +248,19 @@ Public Class NLightCompilation
                         compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & objectIndex & " to specify the index of the element to read.", New IPDataParameter(objectIndex)))
 
                         'read the element
-                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the Reliability of NLight object " & objectName, New LiteralParameter(286, 2)))
+                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the Reliability of NLight object " & objectName, New LiteralParameter(CInt(NLightMemoryElement.NLightChannelObjectReliability), 2)))
                     Case port.Name.EndsWith("Update")
                         'Push the Index 
                         compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & objectIndex & " to specify the index of the element to read.", New IPDataParameter(objectIndex)))
 
                         'read the element
-                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the Update of NLight object " & objectName, New LiteralParameter(287, 2)))
+                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the Update of NLight object " & objectName, New LiteralParameter(CInt(NLightMemoryElement.NLightChannelObjectUpdateReceived), 2)))
                     Case Else
                         'Push the Index 
                         compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push " & objectIndex & " to specify the index of the element to read.", New IPDataParameter(objectIndex)))
 
                         'read the element
-                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the value of NLight object " & objectName, New LiteralParameter(283, 2)))
+                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the value of NLight object " & objectName, New LiteralParameter(CInt(NLightMemoryElement.NLightChannelObjectValue), 2)))
                 End Select
             End If
         End If
@@ -321,14 +321,14 @@ Public Class NLightCompilation
             ' index or sync check is involved.
             If generationMode = InstructionGenerationMode.WriteValue Then
                 'write the element
-                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PopDevice, "Write the value of " & objectName & "NLight object", New LiteralParameter(283, 2)))
+                compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PopDevice, "Write the value of " & objectName & "NLight object", New LiteralParameter(CInt(NLightMemoryElement.NLightChannelObjectValue), 2)))
 
             Else
                 Select Case True
                     ' This branch tests bit 3 of the status flags, as for the non-generic blocks.
                     Case port.Name.EndsWith("OutOfService")
                         ' Read the Status Flags
-                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the StatusFlags of " & objectName & " NLight object", New LiteralParameter(285, 2)))
+                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the StatusFlags of " & objectName & " NLight object", New LiteralParameter(CInt(NLightMemoryElement.NLightChannelObjectStatusFlags), 2)))
                         ' Shift by 3 bits (right)
                         compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push 3 to specify the number of bits to shift.", New IPDataParameter(3)))
                         compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.BitShiftRight, "Shift the flags to read the Fault"))
@@ -337,7 +337,7 @@ Public Class NLightCompilation
                     ' This branch tests bit 1 of the status flags, as for the non-generic blocks.
                     Case port.Name.EndsWith("Fault")
                         ' Read the Status Flags
-                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the StatusFlags of " & objectName & " NLight object", New LiteralParameter(285, 2)))
+                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the StatusFlags of " & objectName & " NLight object", New LiteralParameter(CInt(NLightMemoryElement.NLightChannelObjectStatusFlags), 2)))
                         ' Shift by 1 bit (right)
                         compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push, "Push 1 to specify the number of bits to shift.", New IPDataParameter(1)))
                         compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.BitShiftRight, "Shift the flags to read the Fault"))
@@ -345,13 +345,13 @@ Public Class NLightCompilation
                         compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.BitwiseAnd, "Mask the bit."))
                     Case port.Name.EndsWith("Reliability")
                         'read the element
-                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the Reliability of " & objectName & " NLight object", New LiteralParameter(286, 2)))
+                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the Reliability of " & objectName & " NLight object", New LiteralParameter(CInt(NLightMemoryElement.NLightChannelObjectReliability), 2)))
                     Case port.Name.EndsWith("Update")
                         'read the element
-                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the Update of " & objectName & " NLight object", New LiteralParameter(287, 2)))
+                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the Update of " & objectName & " NLight object", New LiteralParameter(CInt(NLightMemoryElement.NLightChannelObjectUpdateReceived), 2)))
                     Case Else
                         'read the element
-                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the value of " & objectName & " NLight object", New LiteralParameter(283, 2)))
+                        compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice, "Read the value of " & objectName & " NLight object", New LiteralParameter(CInt(NLightMemoryElement.NLightChannelObjectValue), 2)))
                 End Select
             End If
         End If
