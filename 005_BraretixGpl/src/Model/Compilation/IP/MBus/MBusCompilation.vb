@@ -43,7 +43,7 @@ Namespace Model.Compilation.IP.MBus
 
                 If generationMode = InstructionGenerationMode.WriteValue Then
                     ' The device index is placed in the upper 16 bits, and the trigger is written
-                    ' with literal 278 as a 2-byte parameter.
+                    ' with MBusTrigger (278) as a 2-byte parameter.
                     If port Is device.TriggerInput Then
                         ' Push the device index
                         compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.Push,
@@ -53,7 +53,7 @@ Namespace Model.Compilation.IP.MBus
                         ' Perform the device write
                         compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PopDevice,
                                                                              "Write M-Bus device " & resource.Index & " trigger",
-                                                                             New LiteralParameter(278, 2)))
+                                                                             New LiteralParameter(CInt(MBusMemoryElement.MBusTrigger), 2)))
                     End If
 
                 ElseIf generationMode = InstructionGenerationMode.ReadValue Then
@@ -101,16 +101,16 @@ Namespace Model.Compilation.IP.MBus
                         ' The update port was requested.
                         compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice,
                                                                              "Read the Update flag of M-Bus Point " & targetPoint.Name.Value,
-                                                                             New LiteralParameter(&H115, 2)))
+                                                                             New LiteralParameter(CInt(MBusMemoryElement.MbusPointValueUpdate), 2)))
                     ElseIf port.Name.EndsWith(MBusDevice.StatusPortNameEnding) Then
                         ' The status port was requested.
                         compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice,
                                                                              "Read the Status flag of M-Bus Point " & targetPoint.Name.Value,
-                                                                             New LiteralParameter(&H114, 2)))
+                                                                             New LiteralParameter(CInt(MBusMemoryElement.MbusPointReliability), 2)))
                     Else
                         compiler.Output.AddCodeInstruction(New IPInstruction(IPInstructionCode.PushDevice,
                                                                              "Read the value of M-Bus Point " & targetPoint.Name.Value,
-                                                                             New LiteralParameter(&H113, 2)))
+                                                                             New LiteralParameter(CInt(MBusMemoryElement.MBusPointValue), 2)))
 
                     End If
 
