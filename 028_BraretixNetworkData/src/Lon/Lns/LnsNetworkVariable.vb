@@ -321,12 +321,12 @@ Namespace Lon.Lns
 		Private Function GetRawValueForTurbo() As Byte()
 			Try
 				Dim dp As LcaDataPoint = DirectCast(m_LnsNetworkVariable.GetDataPoint(0), LcaDataPoint)
-				Dim b As Array = DirectCast(dp.RawValue, Array)
+				Dim rawValue As Array = DirectCast(dp.RawValue, Array)
 				' Array.Copy goes by position, so a COM array with any lower bound ends up in a
 				' zero-based Byte().
-				Dim ra(b.Length - 1) As Byte
-				Array.Copy(b, ra, b.Length)
-				Return ra
+				Dim result(rawValue.Length - 1) As Byte
+				Array.Copy(rawValue, result, rawValue.Length)
+				Return result
 			Catch ex As COMException
 				ErrorManager.LogErrorBackgroundOnly(ex)
 				' COM failures are rewrapped as NetworkException, which ChangeFormat's
@@ -341,21 +341,21 @@ Namespace Lon.Lns
         Private Sub SetRawValue()
             ' The value is cut or padded to the NV's Length. This call sits outside the Try, so
             ' its failures are not logged here.
-            Dim rr() As Byte = RootFieldNode.GetRawValueOfSize(Length)
+            Dim valueToWrite() As Byte = RootFieldNode.GetRawValueOfSize(Length)
             Try
-                Dim s As New ExplicitMessage(ExplicitMessageType.Write)
+                Dim message As New ExplicitMessage(ExplicitMessageType.Write)
 
                 ' Code = ReportInput OR (ReportOutput << 6) OR selector
-                s.Code = CType(IIf(m_LnsNetworkVariable.Direction = 0, 128 Or 0, 128 Or 64) Or ((CShort(m_LnsNetworkVariable.Selector >> 8) And 63)), ExplicitMessageCode)
+                message.Code = CType(IIf(m_LnsNetworkVariable.Direction = 0, 128 Or 0, 128 Or 64) Or ((CShort(m_LnsNetworkVariable.Selector >> 8) And 63)), ExplicitMessageCode)
                 ' The selector on 8 bits is included in the data
-                Dim ds() As Byte = New Byte(rr.Length) {}
-                ' ds is one byte longer than the value. Byte 0 carries the low 8 bits of the
+                Dim data() As Byte = New Byte(valueToWrite.Length) {}
+                ' data is one byte longer than the value. Byte 0 carries the low 8 bits of the
                 ' selector, and the top 6 bits go into the message code. Example: selector 0x3A05
                 ' on an input gives code 128 Or 58 = 186 and data byte 0 = 0x05, then the value.
-                ds(0) = CByte(CInt(m_LnsNetworkVariable.Selector) And 255)
-                Array.Copy(rr, 0, ds, 1, rr.Length)
-                s.Data = ds
-                Device.SendMessage(s)
+                data(0) = CByte(CInt(m_LnsNetworkVariable.Selector) And 255)
+                Array.Copy(valueToWrite, 0, data, 1, valueToWrite.Length)
+                message.Data = data
+                Device.SendMessage(message)
             Catch ex As COMException
                 ' Warning-level COM errors are swallowed. Save then still marks the value as
                 ' saved.
