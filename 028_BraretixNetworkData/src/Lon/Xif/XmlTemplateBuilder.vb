@@ -396,19 +396,19 @@ Namespace Lon.Xif
         ' A group where every member has the same Length and Selection gets Key¤0, Key¤1, and so
         ' on. The ¤ becomes "_" later, giving Key_0 and Key_1.
         If kvp.Value.Count > 1 Then
-          Dim todo As Boolean = True
+          Dim sameLengthAndSelection As Boolean = True
           For index As Integer = 1 To kvp.Value.Count - 1
             If kvp.Value(index - 1).Length <> kvp.Value(index).Length Then
-              todo = False
+              sameLengthAndSelection = False
               Exit For
             End If
             If kvp.Value(index - 1).Selection <> kvp.Value(index).Selection Then
-              todo = False
+              sameLengthAndSelection = False
               Exit For
             End If
           Next
 
-          If todo Then
+          If sameLengthAndSelection Then
             For index As Integer = 0 To kvp.Value.Count - 1
               m_ConfigurationPropertySlotNames.Add(kvp.Value(index), kvp.Key & "¤" & index)
             Next
