@@ -1653,7 +1653,6 @@ Namespace Lon.Xif
       Private Function GetXifConfiguration(cp As Lon.ConfigurationProperty) As ConfigurationProperty
          For Each extractType As ConfigurationPropertyType In GetConfigurationPropertyBinaryTypes(cp.ReadOnly, cp.IsNci)
             For Each item As ConfigurationProperty In Me.ConfigurationProperties(extractType)
-               Dim test As ConfigurationProperty = item
                If item.Multiple = True Then
                   For Each subItem As ConfigurationProperty In item.ConfigurationProperties
                      If subItem.Offset = cp.MemoryOffset Then Return subItem
