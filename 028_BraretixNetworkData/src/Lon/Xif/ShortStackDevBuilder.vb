@@ -1887,7 +1887,6 @@ Public Class ShortStackDevBuilder
     End Function
 
     Private Function GetItemValueDataWithDimension(ByVal item As ConfigurationProperty) As String
-        Dim temp As String = String.Empty
         Dim tabSize As Integer = 0
         Dim Format = GetCpFormatInfo(item)
 
