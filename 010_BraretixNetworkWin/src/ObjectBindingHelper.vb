@@ -40,20 +40,20 @@ Public Class ObjectBindingHelper
     Public Shared Function IsChildInError(ByVal fromParent As Control) As Boolean
         ' Nothing converts to False, so a container with no bindable descendants reports no
         ' error.
-        Dim s As Boolean = Nothing
+        Dim inError As Boolean = Nothing
         For Each childCtrl As Control In fromParent.Controls
             Dim childObjCtrl As IObjectBindableControl = TryCast(childCtrl, IObjectBindableControl)
             If childObjCtrl IsNot Nothing Then
                 If childObjCtrl.ProgrammerVisible Then
                     ' Or, not OrElse, so every child's IsInError is still read after an error
                     ' has been found. Hidden children never add an error.
-                    s = s Or childObjCtrl.IsInError
+                    inError = inError Or childObjCtrl.IsInError
                 End If
             Else
-                s = s Or IsChildInError(childCtrl)
+                inError = inError Or IsChildInError(childCtrl)
             End If
         Next
-        Return s
+        Return inError
     End Function
 
     Public Shared Sub Save(ByVal fromParent As Control)
