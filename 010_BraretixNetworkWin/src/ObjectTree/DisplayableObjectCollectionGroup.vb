@@ -97,13 +97,13 @@ Public MustInherit Class DisplayableObjectCollectionGroup(Of T)
   Protected Overridable Sub OnAddCollectionElement(ByVal action As DisplayableObjectAction, ByVal obj As IDisplayableObject)
     ' T needs a public parameterless constructor, or Activator throws MissingMethodException. The
     ' new element gets its child node through the Inserted handler, not here.
-    Dim s As T
+    Dim element As T
     If Me.ElementCreationCallback IsNot Nothing Then
-      s = Me.ElementCreationCallback.Invoke(Me)
+      element = Me.ElementCreationCallback.Invoke(Me)
     Else
-      s = CType(Activator.CreateInstance(GetType(T)), T)
+      element = CType(Activator.CreateInstance(GetType(T)), T)
     End If
-    m_Collection.Add(s)
+    m_Collection.Add(element)
   End Sub
 
   Protected Overridable Sub OnClearCollectionElements(ByVal action As DisplayableObjectAction, ByVal obj As IDisplayableObject)
