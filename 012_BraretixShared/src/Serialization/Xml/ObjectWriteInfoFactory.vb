@@ -60,18 +60,18 @@ Namespace Serialization.Xml
                 Case Else
                     ' GetId returns the same id for the same instance and sets writeExtent True
                     ' only the first time, so each class instance gets one shared writer.
-                    Dim x As Long = writer.IdGenerator.GetId(obj, writeExtent)
+                    Dim id As Long = writer.IdGenerator.GetId(obj, writeExtent)
                     'create the class referenced by the id
                     If writeExtent Then
-                        Dim classInfo As New ClassObjectWriteInfo(objName, objType, obj, x)
-                        writer.ClassObjects.Add(CStr(x), classInfo)
+                        Dim classInfo As New ClassObjectWriteInfo(objName, objType, obj, id)
+                        writer.ClassObjects.Add(CStr(id), classInfo)
                     End If
 
                     'return the class
-                    Dim classObj As ClassObjectWriteInfo = writer.ClassObjects(CStr(x))
+                    Dim classObj As ClassObjectWriteInfo = writer.ClassObjects(CStr(id))
                     ' Counts every reference, including the first.
                     classObj.ReferencedCount += 1
-                    ret = writer.ClassObjects(CStr(x))
+                    ret = writer.ClassObjects(CStr(id))
             End Select
             'fulfill derived classes
             If TypeOf ret Is IObjectWriteInfoBuilder Then
