@@ -2737,12 +2737,12 @@ Namespace Graphics.TrendLog
         End Sub
         Public Sub ImportConfig()
             Dim counter As Integer = 0
-            Dim x As Boolean = True
+            Dim retry As Boolean = True
 
             ' Up to three attempts. Only an invalid file reopens the dialog; a cancel or a
             ' successful load ends the loop.
-            While counter < 3 AndAlso x <> False
-                x = False
+            While counter < 3 AndAlso retry <> False
+                retry = False
                 Using ofd = New OpenFileDialog
                     ofd.CheckFileExists = True
                     ofd.InitialDirectory = DocumentFolder
@@ -2756,7 +2756,7 @@ Namespace Graphics.TrendLog
 
                         Catch ex As Exception
                             MessageBox.Show(String.Format("The file '{0}' is not valid configuration file.", ofd.FileName), ApplicationInformation.ApplicationName, MessageBoxButtons.OK, MessageBoxIcon.Error)
-                            x = True
+                            retry = True
                         End Try
 
 
