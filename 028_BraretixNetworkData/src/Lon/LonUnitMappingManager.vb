@@ -164,15 +164,12 @@ Namespace Lon
 
         Public Shared Function GetUnit(stringId As Integer, scope As Drf.FileScope, programId As ProgramIdInfo) As Unit
             LoadMappings()
-            Dim tmp As Unit
-            Dim tmpUnit As Unit = Nothing
             ' The probe holds no unit and is matched through the mapping's Equals; the first match
             ' in load order wins, and Nothing means no match.
             Dim sidMapping As New LonStringIdUnitMapping(stringId, Nothing, scope, programId)
             For Each m As LonUnitMapping In _Mappings
                 If m.Equals(sidMapping) Then
-                    tmp = m.Unit
-                    Return tmp
+                    Return m.Unit
                 End If
             Next
             Return Nothing
@@ -186,13 +183,10 @@ Namespace Lon
         Public Shared Function GetUnit(formatName As String, scope As Drf.FileScope, programId As ProgramIdInfo) As Unit
             LoadMappings()
             Dim fnMapping As LonFormatNameUnitMapping
-            Dim tmp As Unit
-            Dim tmpUnit As Unit = Nothing
             fnMapping = New LonFormatNameUnitMapping(formatName, Nothing, scope, programId)
             For Each m As LonUnitMapping In _Mappings
                 If m.Equals(fnMapping) Then
-                    tmp = m.Unit
-                    Return tmp
+                    Return m.Unit
                 End If
             Next
             Return Nothing
