@@ -502,15 +502,15 @@ Namespace Lon.Xif
                     End Try
 
                     If isInherited = True Then
-                        Dim tmp As FileScope
+                        Dim lineScope As FileScope
 
-                        tmp = Line(LineValueIndex.Mode).Value
+                        lineScope = Line(LineValueIndex.Mode).Value
 
                         Line(LineValueIndex.TypeIndex).Value = m_TypeIndex
                         Line(LineValueIndex.Mode).Value = m_TypeScope
 
                         m_TypeIndex = value
-                        m_TypeScope = tmp
+                        m_TypeScope = lineScope
                     End If
                 End If
 
