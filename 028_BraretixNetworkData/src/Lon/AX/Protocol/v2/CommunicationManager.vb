@@ -458,12 +458,12 @@ Namespace Lon.AX.Protocol.v2
 
             i = 1
             Do While i < 1023
-                Dim o As NetworkTreeBuildOptions
+                Dim buildOption As NetworkTreeBuildOptions
 
-                o = CType(options And i, NetworkTreeBuildOptions)
+                buildOption = CType(options And i, NetworkTreeBuildOptions)
 
-                If o <> NetworkTreeBuildOptions.None Then
-                    Dim attributes As Object() = GetType(NetworkTreeBuildOptions).GetField(o.ToString()).GetCustomAttributes(GetType(System.ComponentModel.DescriptionAttribute), False)
+                If buildOption <> NetworkTreeBuildOptions.None Then
+                    Dim attributes As Object() = GetType(NetworkTreeBuildOptions).GetField(buildOption.ToString()).GetCustomAttributes(GetType(System.ComponentModel.DescriptionAttribute), False)
 
                     If attributes.Length > 0 Then
                         Dim description As DescriptionAttribute = DirectCast(attributes(0), DescriptionAttribute)
