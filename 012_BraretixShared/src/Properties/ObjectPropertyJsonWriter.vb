@@ -111,8 +111,7 @@ Namespace Properties
       End Function
 
       Private Function GetNodeForWriting(ByVal node As JToken) As JContainer
-         Dim parent As JContainer = JsonTools.CreatePropertyFromPath(node, Me.GetPropertyNameForWriting())
-         Return parent
+         Return JsonTools.CreatePropertyFromPath(node, Me.GetPropertyNameForWriting())
       End Function
 
       ''' <summary>
