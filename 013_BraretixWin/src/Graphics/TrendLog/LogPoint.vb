@@ -55,8 +55,7 @@ Namespace Graphics.TrendLog
 
     #Region " Public Functions "
     Public Function GetDrawingPoint() As PointF
-      Dim returnValue As PointF = New PointF(Me.X, Me.Y)
-      Return returnValue
+      Return New PointF(Me.X, Me.Y)
     End Function
 
     ''' <summary>
@@ -65,11 +64,9 @@ Namespace Graphics.TrendLog
     ''' </summary>
     Public Function GetBooleanPoint() As PointF
       If Me.Y > 0 Then
-        Dim p As Point = New Point(Me.X, 1)
-        Return p
+        Return New Point(Me.X, 1)
       Else
-        Dim p As Point = New Point(Me.X, 0)
-        Return p
+        Return New Point(Me.X, 0)
       End If
     End Function
 
