@@ -74,8 +74,7 @@ Namespace Lon.AX.Protocol.v3
         End Sub
 
         Protected Overrides Function DecodeMessage(ByVal messageBytes() As Byte) As Object
-            Dim messageTagUpdateEvent As MessageTagUpdateEvent = DirectCast(LonBcpTransaction.BcpDecoderInstance.DecodeObject(GetType(MessageTagUpdateEvent), messageBytes), MessageTagUpdateEvent)
-            Return messageTagUpdateEvent
+            Return DirectCast(LonBcpTransaction.BcpDecoderInstance.DecodeObject(GetType(MessageTagUpdateEvent), messageBytes), MessageTagUpdateEvent)
         End Function
 
         ''' <summary>
