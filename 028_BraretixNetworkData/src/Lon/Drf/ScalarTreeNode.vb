@@ -120,8 +120,7 @@ Namespace Lon.Drf
                 If Me.NodeInfo.Type = NodeType.UnsignedChar Then
                     Return MyBase.GetValue()
                 End If
-                Dim result As Double = CDbl(MyBase.GetValue())
-                Return result
+                Return CDbl(MyBase.GetValue())
             End Get
             Set(ByVal value As Object)
                 Dim entity = OwnerEntity

@@ -52,8 +52,7 @@ Namespace Lon.Drf
         ''' (1, -1, 0) gives 215.
         ''' </summary>
         Public Shared Function ApplyReverseScaleToValue(ByVal value As Double, ByVal scale As ScaleInfo) As Double
-            Dim returnedValue = -scale.ScaleC + value / (scale.ScaleA * Math.Pow(10, scale.ScaleB))
-            Return returnedValue
+            Return -scale.ScaleC + value / (scale.ScaleA * Math.Pow(10, scale.ScaleB))
         End Function
 
     End Class
