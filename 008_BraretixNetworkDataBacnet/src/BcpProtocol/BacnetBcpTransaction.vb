@@ -75,8 +75,8 @@ Namespace BcpProtocol
         Throw New InvalidOperationException("The RequestObject must define a PduType attribute.")
       End If
 
-      serviceByte = CType(CType(RequestObject, Object).GetType().GetCustomAttributes(GetType(Braretix.Network.Data.Bacnet.BcpProtocol.FieldBus.FieldBusServiceAttribute), True)(0), Braretix.Network.Data.Bacnet.BcpProtocol.FieldBus.FieldBusServiceAttribute).FieldBusService
-      pduTypeByte = CType(CType(RequestObject, Object).GetType().GetCustomAttributes(GetType(Braretix.Network.Data.Bacnet.BcpProtocol.FieldBus.PduTypeAttribute), True)(0), Braretix.Network.Data.Bacnet.BcpProtocol.FieldBus.PduTypeAttribute).PduType
+      serviceByte = CType(RequestObject.GetType().GetCustomAttributes(GetType(Braretix.Network.Data.Bacnet.BcpProtocol.FieldBus.FieldBusServiceAttribute), True)(0), Braretix.Network.Data.Bacnet.BcpProtocol.FieldBus.FieldBusServiceAttribute).FieldBusService
+      pduTypeByte = CType(RequestObject.GetType().GetCustomAttributes(GetType(Braretix.Network.Data.Bacnet.BcpProtocol.FieldBus.PduTypeAttribute), True)(0), Braretix.Network.Data.Bacnet.BcpProtocol.FieldBus.PduTypeAttribute).PduType
 
       Dim serviceParameterBytes As Byte() = BcpEncoderInstance.EncodeObject(RequestObject)
       ' An upper bound of Length + 15 gives Length + 16 bytes. For example, 10 parameter bytes
@@ -178,7 +178,7 @@ Namespace BcpProtocol
     ''' </summary>
     Private Sub DecodeFieldBusFailureResponse(ByVal objectBytes As Byte())
 
-      Dim attributes As Object() = CType(RequestObject, Object).GetType().GetCustomAttributes(GetType(Braretix.Network.Data.BcpProtocol.v3.FieldBus.FieldBusErrorObjectTypeAttribute), True)
+      Dim attributes As Object() = RequestObject.GetType().GetCustomAttributes(GetType(Braretix.Network.Data.BcpProtocol.v3.FieldBus.FieldBusErrorObjectTypeAttribute), True)
 
       If attributes.Length = 0 Then
         Throw New InvalidOperationException("The RequestObject must define the FieldBusErrorObjectType attribute to specify the type of object to use for failure requests.")
