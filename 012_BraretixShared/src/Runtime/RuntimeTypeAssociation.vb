@@ -73,7 +73,7 @@ Public Class RuntimeTypeAssociation
       m_Type = type
       ' Called with no extra arguments, the ParamArray is an empty array and the association
       ' starts empty.
-      m_AssociatedTypes.AddRange(CType(associatedTypes, IEnumerable(Of Type)))
+      m_AssociatedTypes.AddRange(associatedTypes)
    End Sub
 
 #End Region
