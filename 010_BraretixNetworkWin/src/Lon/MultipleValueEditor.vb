@@ -410,7 +410,7 @@ Partial Public Class MultipleValueEditor
 
         Dim maxFieldNameWidth As Integer
 
-        For Each subField As Braretix.Network.Data.Lon.Drf.TreeNodeBase In CType(field, Braretix.Network.Data.Lon.Drf.TreeNodeBase).Nodes
+        For Each subField As Braretix.Network.Data.Lon.Drf.TreeNodeBase In field.Nodes
 
             Dim subEditor As EditorInfo = BuildEditors(subField, ei)
 
