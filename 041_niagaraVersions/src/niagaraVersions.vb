@@ -51,7 +51,7 @@ Module NiagaraVersions
         bMinAndMaxEqual = True
 
         Dim arg As String
-        Dim args0 As String()
+        Dim argParts As String()
         Dim key As String
         Dim value As String
         Dim folders As String()
@@ -62,14 +62,14 @@ Module NiagaraVersions
             If arg.StartsWith("-") Then
                 ' A value that itself holds "=" splits into more than two parts and is left empty,
                 ' which then fails the path or version checks.
-                args0 = arg.Split("="c)
+                argParts = arg.Split("="c)
                 value = String.Empty
-                If args0.Length = 2 Then
-                    value = args0(1)
+                If argParts.Length = 2 Then
+                    value = argParts(1)
                 End If
                 ' Unknown keys, and a bare "-", match no case and are ignored. A repeated key
                 ' keeps the last value.
-                key = args0(0).Substring(1)
+                key = argParts(0).Substring(1)
                 Select Case key
                     Case "a"
                         bMinAndMaxEqual = False
@@ -135,9 +135,9 @@ Module NiagaraVersions
                             iReturnCode = -1
                         Else
                             folders = FindNiagaraFolders(vBase, vVersion, vMaxVersion, bMinAndMaxEqual)
-                            Dim sStr As String
-                            For Each sStr In folders
-                                Console.WriteLine(sStr)
+                            Dim folder As String
+                            For Each folder In folders
+                                Console.WriteLine(folder)
                             Next
                         End If
                     Case "isInstall"
