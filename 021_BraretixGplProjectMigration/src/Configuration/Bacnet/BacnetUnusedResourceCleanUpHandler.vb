@@ -75,11 +75,11 @@ Namespace Configuration.Bacnet
             RemoveHandler Me.Project.TaskManager.TaskAdding, AddressOf OnTaskManagerAddingTask
         End Sub
         Private Sub OnTaskManagerAddingTask(ByVal sender As Object, ByVal e As Gpl.Model.TaskAddingEventArgs)
-            Dim t As DeleteResourceTask = TryCast(e.Task, DeleteResourceTask)
-            If t IsNot Nothing Then
+            Dim deleteTask As DeleteResourceTask = TryCast(e.Task, DeleteResourceTask)
+            If deleteTask IsNot Nothing Then
                 ' The key must be built the same way as at recording: the type name followed by
                 ' the index.
-                If m_DeletedResource.Contains(t.ResourceType.Name & t.ResourceIndex) Then
+                If m_DeletedResource.Contains(deleteTask.ResourceType.Name & deleteTask.ResourceIndex) Then
                     e.Canceled = True
                 End If
             End If
