@@ -203,8 +203,7 @@ Namespace Controls
                 Public Bottom As Integer
 
                 Public Overrides Function ToString() As String
-                    Dim temp As New Rectangle(Left, Top, Right - Left, Bottom - Top)
-                    Return temp.ToString()
+                    Return New Rectangle(Left, Top, Right - Left, Bottom - Top).ToString()
                 End Function
             End Structure
 
