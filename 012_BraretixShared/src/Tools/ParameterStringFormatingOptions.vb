@@ -78,23 +78,23 @@ Namespace Tools
 
         Public ReadOnly Property ScanningPattern() As String
             Get
-                Dim q, n, s As String
+                Dim escapedQuotation, escapedNameValueSeparator, escapedParameterSeparator As String
                 Dim pattern As String
                 ' Escaped because a custom delimiter such as '|' or '.' would otherwise act as a
                 ' regex operator.
-                q = System.Text.RegularExpressions.Regex.Escape(CStr(Me.QuotationDelimiter))
-                n = System.Text.RegularExpressions.Regex.Escape(CStr(Me.NameValueSeparator))
-                s = System.Text.RegularExpressions.Regex.Escape(CStr(Me.ParameterSeparator))
+                escapedQuotation = System.Text.RegularExpressions.Regex.Escape(CStr(Me.QuotationDelimiter))
+                escapedNameValueSeparator = System.Text.RegularExpressions.Regex.Escape(CStr(Me.NameValueSeparator))
+                escapedParameterSeparator = System.Text.RegularExpressions.Regex.Escape(CStr(Me.ParameterSeparator))
                 ' A Format outside the enum throws here, on each read, not when Format is set.
                 Select Case Me.Format
                     Case Tools.ParameterStringFormat.ValueParametersOnly
-                        pattern = String.Format(ValueParametersOnlyPatternFormat, q, s)
+                        pattern = String.Format(ValueParametersOnlyPatternFormat, escapedQuotation, escapedParameterSeparator)
                         Exit Select
                     Case Tools.ParameterStringFormat.NamedParametersOnly
-                        pattern = String.Format(NamedParametersOnlyPatternFormat, q, s, n)
+                        pattern = String.Format(NamedParametersOnlyPatternFormat, escapedQuotation, escapedParameterSeparator, escapedNameValueSeparator)
                         Exit Select
                     Case Tools.ParameterStringFormat.NamedAndValueParameters
-                        pattern = String.Format(NamedAndValueParametersPatternFormat, q, s, n)
+                        pattern = String.Format(NamedAndValueParametersPatternFormat, escapedQuotation, escapedParameterSeparator, escapedNameValueSeparator)
                         Exit Select
                     Case Else
                         Throw New ArgumentException(String.Format("Unknown parameter string format of {0}", Me.Format.ToString))
