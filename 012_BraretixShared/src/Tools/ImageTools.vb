@@ -84,16 +84,16 @@ Namespace Tools
             If (value Is Nothing) Then
                 Return Nothing
             End If
-            Dim n As New Bitmap(value.Width, value.Height)
+            Dim result As New Bitmap(value.Width, value.Height)
             For i As Integer = 0 To value.Width() - 1
                 For j As Integer = 0 To value.Height() - 1
-                    Dim k As Color = value.GetPixel(i, j)
+                    Dim pixel As Color = value.GetPixel(i, j)
                     ' Alpha is kept and each channel is mirrored: (200, 10, 20, 30) becomes (200,
                     ' 245, 235, 225).
-                    n.SetPixel(i, j, Color.FromArgb(k.A, 255 - k.R, 255 - k.G, 255 - k.B))
+                    result.SetPixel(i, j, Color.FromArgb(pixel.A, 255 - pixel.R, 255 - pixel.G, 255 - pixel.B))
                 Next
             Next
-            Return n
+            Return result
         End Function
 
         ''' <summary>
@@ -142,33 +142,33 @@ Namespace Tools
         End Function
 
         Private Shared Function ConvertToColorByAlpha(ByVal value As Bitmap, ByVal toColor As Color) As Bitmap
-            Dim n As New Bitmap(value.Width, value.Height)
+            Dim result As New Bitmap(value.Width, value.Height)
             For i As Integer = 0 To value.Width() - 1
                 For j As Integer = 0 To value.Height() - 1
-                    Dim k As Color = value.GetPixel(i, j)
+                    Dim pixel As Color = value.GetPixel(i, j)
                     ' Fully transparent pixels are not written and keep the new bitmap's initial
                     ' value.
-                    If (k.A > 0) Then
-                        n.SetPixel(i, j, Color.FromArgb(k.A, toColor))
+                    If (pixel.A > 0) Then
+                        result.SetPixel(i, j, Color.FromArgb(pixel.A, toColor))
                     End If
                 Next
             Next
-            Return n
+            Return result
         End Function
         Private Shared Function ConvertToColorByGrayscaleToTransparence(ByVal value As Bitmap, ByVal toColor As Color) As Bitmap
-            Dim n As New Bitmap(value.Width, value.Height)
+            Dim result As New Bitmap(value.Width, value.Height)
             For i As Integer = 0 To value.Width() - 1
                 For j As Integer = 0 To value.Height() - 1
-                    Dim k As Color = value.GetPixel(i, j)
-                    ' The weights sum to 1, so x stays within 0 to 255. Light pixels turn
+                    Dim pixel As Color = value.GetPixel(i, j)
+                    ' The weights sum to 1, so gray stays within 0 to 255. Light pixels turn
                     ' transparent and dark ones opaque: grey 100 gives alpha 155. The source alpha
                     ' scales it, so a transparent pixel stays transparent.
-                    Dim x As Byte = CByte(k.R * 0.3 + k.G * 0.59 + k.B * 0.11)
-                    n.SetPixel(i, j, Color.FromArgb((255 - x) * k.A \ 255, _
+                    Dim gray As Byte = CByte(pixel.R * 0.3 + pixel.G * 0.59 + pixel.B * 0.11)
+                    result.SetPixel(i, j, Color.FromArgb((255 - gray) * pixel.A \ 255, _
                                                     toColor))
                 Next
             Next
-            Return n
+            Return result
         End Function
 
         Public Shared Function IsConverted(ByVal value As Bitmap) As Boolean
@@ -182,13 +182,13 @@ Namespace Tools
 
             For i As Integer = 0 To value.Width - 1
                 For j As Integer = 0 To value.Height - 1
-                    Dim k As Color = value.GetPixel(i, j)
+                    Dim pixel As Color = value.GetPixel(i, j)
 
                     ' Alpha up to 5 counts as transparent and above 85 as opaque; values in
                     ' between count for neither.
-                    If (k.A <= 5) Then
+                    If (pixel.A <= 5) Then
                         countLow += 1
-                    ElseIf (k.A > 85) Then
+                    ElseIf (pixel.A > 85) Then
                         countHigh += 1
                     End If
                 Next
