@@ -252,13 +252,13 @@ Namespace Properties
 
             'then if no custom method name and plain enum then return standard enum members
             If String.IsNullOrEmpty(Me.MethodName) AndAlso prop.ValueType.IsEnum Then
-                Dim temp = Me.GetStandardEnumMembers(prop)
+                Dim members = Me.GetStandardEnumMembers(prop)
                 If Me.SortMembers Then
                     ' Sorts by Name with the default string comparer and replaces the unsorted
                     ' list.
-                    temp = (From t In temp Order By t.Name).ToList
+                    members = (From t In members Order By t.Name).ToList
                 End If
-                Return temp
+                Return members
             End If
 
             'Now we need to handle the case of using a custom method name for providing these members
