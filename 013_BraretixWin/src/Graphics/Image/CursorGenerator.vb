@@ -76,20 +76,20 @@ Namespace Graphics.Image
       DisposeCursor()
 
       Dim ptr As IntPtr
-      Dim tmp As New IconInfo
+      Dim cursorInfo As New IconInfo
 
-      tmp.xHotspot = Me.m_HotSpotPoint.X
-      tmp.yHotspot = Me.m_HotSpotPoint.Y
+      cursorInfo.xHotspot = Me.m_HotSpotPoint.X
+      cursorInfo.yHotspot = Me.m_HotSpotPoint.Y
       ' False marks the result as a cursor, so the hotspot fields are used.
-      tmp.fIcon = False
+      cursorInfo.fIcon = False
       ' Each GetHbitmap call returns a new GDI bitmap handle, so the mask and color are separate
       ' objects and both must be deleted below.
-      tmp.hbmMask = image.GetHbitmap(Color.FromArgb(0, 255, 255, 255))
-      tmp.hbmColor = image.GetHbitmap(Color.FromArgb(0, 255, 255, 255))
+      cursorInfo.hbmMask = image.GetHbitmap(Color.FromArgb(0, 255, 255, 255))
+      cursorInfo.hbmColor = image.GetHbitmap(Color.FromArgb(0, 255, 255, 255))
 
-      ptr = Marshal.AllocHGlobal(Marshal.SizeOf(tmp))
+      ptr = Marshal.AllocHGlobal(Marshal.SizeOf(cursorInfo))
 
-      Marshal.StructureToPtr(tmp, ptr, True)
+      Marshal.StructureToPtr(cursorInfo, ptr, True)
 
       ' CreateIconIndirect copies the bitmaps, so they and the unmanaged structure can be freed
       ' right after this call.
@@ -102,13 +102,13 @@ Namespace Graphics.Image
       ptr = Nothing
 
       'Dispose bitmap 
-      If tmp.hbmMask <> IntPtr.Zero Then
-        DeleteObject(tmp.hbmMask)
+      If cursorInfo.hbmMask <> IntPtr.Zero Then
+        DeleteObject(cursorInfo.hbmMask)
       End If
-      If tmp.hbmColor <> IntPtr.Zero Then
-        DeleteObject(tmp.hbmColor)
+      If cursorInfo.hbmColor <> IntPtr.Zero Then
+        DeleteObject(cursorInfo.hbmColor)
       End If
-      tmp = Nothing
+      cursorInfo = Nothing
 
       ' This cursor wraps m_CursorPtr, which DisposeCursor destroys, so it stays usable only until
       ' the next CreateCursor or Dispose.
