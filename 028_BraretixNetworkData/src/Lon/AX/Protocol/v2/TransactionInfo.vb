@@ -256,7 +256,7 @@ Public Class TransactionInfo
 
         Dim buffer(0 To messageLength - 1) As Byte
 
-        BinaryConverter.PutBytes(CInt(messageLength), buffer, 0, Endianness.LittleEndian)
+        BinaryConverter.PutBytes(messageLength, buffer, 0, Endianness.LittleEndian)
 
         BinaryConverter.PutBytes(CShort(Me.m_Command), buffer, 4, Endianness.LittleEndian)
 
@@ -266,7 +266,7 @@ Public Class TransactionInfo
 
         BinaryConverter.PutBytes(CShort(Me.m_DataType), buffer, 10, Endianness.LittleEndian)
 
-        BinaryConverter.PutBytes(CInt(dataToSendLength), buffer, 12, Endianness.LittleEndian)
+        BinaryConverter.PutBytes(dataToSendLength, buffer, 12, Endianness.LittleEndian)
 
         If dataToSend IsNot Nothing Then
             Array.Copy(dataToSend, 0, buffer, headerLength, dataToSendLength)
