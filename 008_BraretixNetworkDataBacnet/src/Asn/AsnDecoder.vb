@@ -439,7 +439,7 @@ Namespace Asn
         ' and otherwise it is taken mod 7, so 7 becomes Sunday (0).
         Return New DateInfo(bytes(0), bytes(1), bytes(2), If(bytes(3) = 255, CType(255, System.DayOfWeek), CType(bytes(3) Mod 7, System.DayOfWeek)))
       Else
-        Return New DateInfo(bytes(0) + 1900, bytes(1), bytes(2), If(bytes(3) = 255, CType(255, System.DayOfWeek), CType(bytes(3) Mod 7, System.DayOfWeek)))
+        Return New DateInfo(bytes(0) + AsnUtils.AsnBaseYear, bytes(1), bytes(2), If(bytes(3) = 255, CType(255, System.DayOfWeek), CType(bytes(3) Mod 7, System.DayOfWeek)))
       End If
     End Function
 
