@@ -188,40 +188,40 @@ Public NotInheritable Class ArrayTools
     Private Shared Sub InternalQuickSort(Of T)(elements As T(), left As Integer, right As Integer, comparer As IComparer(Of T))
         Do
             Dim i As Integer = left
-            Dim num As Integer = right
-            Dim index As Integer = i + ((num - i) >> 1)
+            Dim j As Integer = right
+            Dim index As Integer = i + ((j - i) >> 1)
             ArrayTools.SwapIfGreaterWithItems(Of T)(elements, comparer, i, index)
-            ArrayTools.SwapIfGreaterWithItems(Of T)(elements, comparer, i, num)
-            ArrayTools.SwapIfGreaterWithItems(Of T)(elements, comparer, index, num)
+            ArrayTools.SwapIfGreaterWithItems(Of T)(elements, comparer, i, j)
+            ArrayTools.SwapIfGreaterWithItems(Of T)(elements, comparer, index, j)
             Dim pivot As T = elements(index)
             Do
                 While comparer.Compare(elements(i), pivot) < 0
                     i += 1
                 End While
-                While comparer.Compare(pivot, elements(num)) < 0
-                    num -= 1
+                While comparer.Compare(pivot, elements(j)) < 0
+                    j -= 1
                 End While
-                If i > num Then
+                If i > j Then
                     Exit Do
                 End If
-                If i < num Then
+                If i < j Then
                     Dim obj As T = elements(i)
-                    elements(i) = elements(num)
-                    elements(num) = obj
+                    elements(i) = elements(j)
+                    elements(j) = obj
                 End If
                 i += 1
-                num -= 1
-            Loop While i <= num
-            If num - left <= right - i Then
-                If left < num Then
-                    ArrayTools.InternalQuickSort(Of T)(elements, left, num, comparer)
+                j -= 1
+            Loop While i <= j
+            If j - left <= right - i Then
+                If left < j Then
+                    ArrayTools.InternalQuickSort(Of T)(elements, left, j, comparer)
                 End If
                 left = i
             Else
                 If i < right Then
                     ArrayTools.InternalQuickSort(Of T)(elements, i, right, comparer)
                 End If
-                right = num
+                right = j
             End If
         Loop While left < right
     End Sub
