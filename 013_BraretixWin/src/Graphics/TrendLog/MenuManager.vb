@@ -244,14 +244,14 @@ Public Class MenuManager
                 Case SeriesOperation.ReduceThicknessForAllSeries.ToString
                     ' Enabled if at least one series can still be thinned. For example,
                     ' thicknesses 1, 1 and 3 enable it, while all 1s disable it.
-                    Dim flag As Boolean = False
+                    Dim anyThicker As Boolean = False
                     For Each s As Series In Owner.Series
                         If s.Thickness > 1 Then
-                            flag = True
+                            anyThicker = True
                             Exit For
                         End If
                     Next
-                    menu.Enabled = flag
+                    menu.Enabled = anyThicker
                 Case SeriesOperation.ChangePointPattern.ToString
                     menu.Enabled = Owner.DrawSeriesPoint
             End Select
