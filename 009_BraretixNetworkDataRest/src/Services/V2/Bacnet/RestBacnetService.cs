@@ -231,10 +231,10 @@ namespace Braretix.Network.Data.Rest.Services.V2.Bacnet
                 propertyReferences.Add(new ObjectPropertyReference(bacnetObjectIdentifier, property));
             }
 
-            var test =  ReadObjectProperties(propertyReferences);
+            var values =  ReadObjectProperties(propertyReferences);
             
             var result = new Dictionary<PropertyIdentifier, object>();
-            foreach (var item in test)
+            foreach (var item in values)
             {
                 // Keys are reduced to the property identifier alone. Two references that differ
                 // only by array index would collide, and Add throws on the duplicate.

@@ -41,10 +41,10 @@ namespace Braretix.Network.Data.Rest.Services.V2.Bacnet
                 propertyReferences.Add(new ObjectPropertyReference(bacnetObjectIdentifier, property));
             }
 
-            var test = ReadRemoteProperties(deviceInstance, propertyReferences);
+            var values = ReadRemoteProperties(deviceInstance, propertyReferences);
 
             var result = new Dictionary<PropertyIdentifier, object>();
-            foreach (var item in test)
+            foreach (var item in values)
             {
                 // Keys are reduced to the property identifier. Duplicate identifiers in the input
                 // make Add throw.
