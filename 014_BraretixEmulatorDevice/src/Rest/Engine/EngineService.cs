@@ -62,7 +62,7 @@ namespace Braretix.Emulator.Device.Rest.Engine
                 var bacnetObjectType = (resource is BacnetObjectResource)
                     ? (resource as BacnetObjectResource).ObjectType.ToString() : null;
                 var bacnetObjectName = (resource as BacnetObjectResource)?.ObjectName ?? resource.Name.Value;
-                var bacnetObjctCrc = resource.FileCrc;
+                var fileCrc = resource.FileCrc;
 
                 resourceInfoList.Add(new ResourceInfo()
                 {
@@ -70,7 +70,7 @@ namespace Braretix.Emulator.Device.Rest.Engine
                     Number = index,
                     BacnetObjectType = bacnetObjectType,
                     Name = bacnetObjectName,
-                    Crc = bacnetObjctCrc,
+                    Crc = fileCrc,
                 });
             }
 
