@@ -37,7 +37,7 @@ namespace Braretix.Emulator.DeviceRunner
                         // The mutex is created with initial ownership and not kept in a field, so
                         // only the Console.Read wait keeps the process alive while it may hold it;
                         // an exception here is logged and startup continues.
-                        var createdNew = new Mutex(true, $"Braretix_Gfx_Emulator_{arguments.ModelType}");
+                        var mutex = new Mutex(true, $"Braretix_Gfx_Emulator_{arguments.ModelType}");
                     }
                     catch (Exception ex)
                     {
