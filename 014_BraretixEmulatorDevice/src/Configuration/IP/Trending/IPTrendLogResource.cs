@@ -290,8 +290,8 @@ namespace Braretix.Emulator.Device.Configuration.IP.Trending
             // discarded.
             if (LoggingProvider.Bacnet.IsTraceEnabled)
             {
-                var j = Newtonsoft.Json.JsonConvert.SerializeObject(record);
-                LoggingProvider.Bacnet.Trace($"New trend log record retreived on {loggedObjectIdentifier}: {j}");
+                var json = Newtonsoft.Json.JsonConvert.SerializeObject(record);
+                LoggingProvider.Bacnet.Trace($"New trend log record retreived on {loggedObjectIdentifier}: {json}");
             }
         }
 
