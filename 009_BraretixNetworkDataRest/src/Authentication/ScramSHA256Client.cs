@@ -125,8 +125,7 @@ namespace Braretix.Network.Data.Rest.Authentication
       {
         var pbkdf2 = new Pbkdf2(passwordHmac, Encoding.UTF8.GetBytes(normalizedPassword), salt, iterationCount);
         // Thirty-two bytes, the SHA-256 output size, are taken as the salted password.
-        byte[] saltedPassword = pbkdf2.GetBytes(32);
-        m_SaltedPassword = saltedPassword;
+        m_SaltedPassword = pbkdf2.GetBytes(32);
       }
     }
 
@@ -217,8 +216,7 @@ namespace Braretix.Network.Data.Rest.Authentication
     private byte[] GetServerSignature()
     {
       byte[] serverKey = HashMAC256(m_SaltedPassword, Encoding.UTF8.GetBytes("Server Key"));
-      byte[] serverSignature = HashMAC256(serverKey, Encoding.UTF8.GetBytes(m_AuthenticationMessage));
-      return serverSignature;
+      return HashMAC256(serverKey, Encoding.UTF8.GetBytes(m_AuthenticationMessage));
     }
 
     private byte[] Hash256(byte[] toBeHashed)
