@@ -44,12 +44,12 @@ namespace Braretix.Network.Data.Rest.Authentication
     private void SetupCredentials(string authorization)
     {
       // Expects a "Basic " header; anything shorter or not Base64 throws here.
-      byte[] param = Convert.FromBase64String(authorization.Substring("Basic ".Length));
+      byte[] decoded = Convert.FromBase64String(authorization.Substring("Basic ".Length));
       // Splits only at the first colon, so a password may itself contain colons; a value with no
       // colon throws on the next lines.
-      string[] array = Encoding.ASCII.GetString(param).Split(new[] { ':' }, 2);
-      m_Username = array[0];
-      m_Password = array[1];
+      string[] userAndPassword = Encoding.ASCII.GetString(decoded).Split(new[] { ':' }, 2);
+      m_Username = userAndPassword[0];
+      m_Password = userAndPassword[1];
     }
 
     /// <summary>
