@@ -254,9 +254,9 @@ namespace Braretix.Network.Data.Rest.Requests
             // A lazy match takes each "{Name}" separately, so "files/{Path}/{FileName}" gives two
             // matches.
             string pattern = "{(.*?)\\}";
-            string temp = source;
+            string expanded = source;
             Regex regex = new Regex(pattern);
-            string[] matches = (from Match m in regex.Matches(temp)
+            string[] matches = (from Match m in regex.Matches(expanded)
                                 select m.Value).ToArray();
 
             foreach (var match in matches)
@@ -276,10 +276,10 @@ namespace Braretix.Network.Data.Rest.Requests
 
                 // Each match is replaced everywhere it occurs, so a repeated placeholder is filled
                 // on every occurrence.
-                temp = temp.Replace(match, Convert.ToString(requestValue,CultureInfo.InvariantCulture));
+                expanded = expanded.Replace(match, Convert.ToString(requestValue,CultureInfo.InvariantCulture));
             }
 
-            return temp;
+            return expanded;
         }
     }
 
