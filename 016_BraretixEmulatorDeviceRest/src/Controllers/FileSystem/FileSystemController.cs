@@ -290,7 +290,7 @@ namespace Braretix.Emulator.Device.Rest.Controllers.FileSystem
             {
                 IHttpActionResult response = null;
 
-                List<Tuple<string, Exception>> failedEXception = new List<Tuple<string, Exception>>();
+                List<Tuple<string, Exception>> failedDeletions = new List<Tuple<string, Exception>>();
                 var tasks = content.Files.Select(async file =>
                 {
                     try
@@ -300,7 +300,7 @@ namespace Braretix.Emulator.Device.Rest.Controllers.FileSystem
                     catch (Exception ex)
                     {
                         Helper.Instance.DefaultLogger.Error("Error occured while deleting file : " + file, ex);
-                        failedEXception.Add(Tuple.Create(file, ex));
+                        failedDeletions.Add(Tuple.Create(file, ex));
                     }
                 });
 
@@ -313,9 +313,9 @@ namespace Braretix.Emulator.Device.Rest.Controllers.FileSystem
                     Helper.Instance.DefaultLogger.Error("Error occured while deleting multiple files", ex);
                 }
 
-                if (failedEXception.Count > 0)
+                if (failedDeletions.Count > 0)
                 {
-                    var failures = failedEXception.Select(failure => new DeleteFileFailureDTO
+                    var failures = failedDeletions.Select(failure => new DeleteFileFailureDTO
                     {
                         Href = failure.Item1,
                         Status = 404,
