@@ -181,7 +181,7 @@ namespace Braretix.Network.Data.Rest.Services.V1.IP
 		public void RefreshInformation()
         {
 			InformationRequest request = new InformationRequest();
-			IRestResponse response = (IRestResponse)SendRequest(request);
+			IRestResponse response = SendRequest(request);
 			var xmlDoc = new XmlDocument();
 			xmlDoc.LoadXml(response.Content);
 			// The root element is used whatever its name, so the XPaths below are relative to it.

@@ -89,7 +89,7 @@ namespace Braretix.Network.Data.Rest.Services.V1.IP
 
 			try
 			{
-				var response = (IRestResponse)SendRequest(request);
+				var response = SendRequest(request);
 				// A 404 reply is turned into a specific message. The FileNotFoundException thrown
 				// here is then caught below and wrapped again with the read message.
 				if (response.StatusCode == HttpStatusCode.NotFound)
@@ -117,7 +117,7 @@ namespace Braretix.Network.Data.Rest.Services.V1.IP
 
 			try
 			{
-				var response = (IRestResponse)SendRequest(request);
+				var response = SendRequest(request);
 				if (response.StatusCode == HttpStatusCode.NotFound)
 					throw new FileNotFoundException("The specified path does not exist.", path);
 
@@ -174,7 +174,7 @@ namespace Braretix.Network.Data.Rest.Services.V1.IP
 			}
 
 			request.PathsXml = doc.OuterXml;
-			var response = (IRestResponse)SendRequest(request);
+			var response = SendRequest(request);
 
 			// 207 Multi-Status means only part of the batch succeeded. Other codes are not checked
 			// here.

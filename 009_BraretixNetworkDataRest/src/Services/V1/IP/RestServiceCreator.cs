@@ -14,7 +14,7 @@ namespace Braretix.Network.Data.Rest.Services.V1.IP
 		///<inheritdoc/>
 		public void CreateServices(IRestCommunicationService restCommunicationService, INetworkObject owner)
 		{
-			var response = (IRestResponse)restCommunicationService.SendRequest(new InformationRequest());
+			var response = restCommunicationService.SendRequest(new InformationRequest());
 			// Any status other than 200 adds no services, and nothing is thrown.
 			if (response.StatusCode == HttpStatusCode.OK)
 			{
