@@ -114,9 +114,7 @@ namespace Braretix.Network.Data.Rest.Services.V1.Lon
 
         public INetworkObject GetObjectFromQuery(string query, bool caseSensitive)
         {
-            INetworkObject result = ObjectTools.GetObjectFromQuery(this, query, caseSensitive) as INetworkObject;
-
-            return result;
+            return ObjectTools.GetObjectFromQuery(this, query, caseSensitive) as INetworkObject;
         }
     }
 }
