@@ -44,12 +44,12 @@ namespace Braretix.Network.Data.Rest.Services
 		{
 			m_Owner = owner;
 
-			var uuid = ((XmlNode)dbInfoNode).SelectSingleNode("Uid");
+			var uuid = dbInfoNode.SelectSingleNode("Uid");
 			if (uuid != null)
 			{
 				this.m_UniqueIdentifier = uuid.InnerText;
 			}
-			var href = ((XmlNode)dbInfoNode).SelectSingleNode("Href").InnerText;
+			var href = dbInfoNode.SelectSingleNode("Href").InnerText;
 			href = href.Trim(new char[] { ' ', '/' });
 			if (href.StartsWith("api/rest/v1"))
 				href = href.Remove(0, "api/rest/v1".Length).TrimStart(new char[] { '/' });
