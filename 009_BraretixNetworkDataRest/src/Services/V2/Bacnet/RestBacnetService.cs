@@ -84,7 +84,7 @@ namespace Braretix.Network.Data.Rest.Services.V2.Bacnet
         /// </summary>
         public void RefreshState()
         {
-            var oi = new ObjectIdentifier(ObjectType.Device, 4194303);
+            var deviceIdentifier = new ObjectIdentifier(ObjectType.Device, 4194303);
 
             //Keep the old device status to detect the change.
             DeviceStatus oldStatus = m_CurrentState; 
@@ -95,7 +95,7 @@ namespace Braretix.Network.Data.Rest.Services.V2.Bacnet
                 // Instance 4194303 is the BACnet wildcard device instance, so the read targets the
                 // controller's own device object whatever its real instance number. The 10000
                 // timeout is passed on as NetworkTimeOut.
-                m_CurrentState = ReadObjectProperty<DeviceStatus>(oi, PropertyIdentifier.SystemStatus, -1, 10000);
+                m_CurrentState = ReadObjectProperty<DeviceStatus>(deviceIdentifier, PropertyIdentifier.SystemStatus, -1, 10000);
             }
             catch (Exception ex)
             {
