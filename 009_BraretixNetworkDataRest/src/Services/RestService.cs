@@ -65,19 +65,19 @@ namespace Braretix.Network.Data.Rest.Services
             remoteApiVersions = null;
 
             // parameter from RestCommunicationService service
-            RestCommunicationService r = Owner.GetRoot().GetService<RestCommunicationService>();
-            if (r != null)
+            RestCommunicationService rootCommunication = Owner.GetRoot().GetService<RestCommunicationService>();
+            if (rootCommunication != null)
             {
-                baseUrl = r.BaseUrl;
-                remoteApiVersions = r.RemoteApiVersions;
+                baseUrl = rootCommunication.BaseUrl;
+                remoteApiVersions = rootCommunication.RemoteApiVersions;
             }
 
             // parameter from ProxyRestCommunicationService service
-            ProxyRestCommunicationService p = Owner.GetService<ProxyRestCommunicationService>();
-            if (p != null)
+            ProxyRestCommunicationService proxyCommunication = Owner.GetService<ProxyRestCommunicationService>();
+            if (proxyCommunication != null)
             {
-                baseUrl = p.BaseUrl;
-                remoteApiVersions = p.RemoteApiVersions;
+                baseUrl = proxyCommunication.BaseUrl;
+                remoteApiVersions = proxyCommunication.RemoteApiVersions;
             }
 
             // parameter from the service
