@@ -37,11 +37,11 @@ namespace Braretix.Emulator.Device.Configuration.Common
         {
             base.ReadPropertiesFromXml( service, node );
 
-            string[] tab = OwnerId.Split( new char[] { '/' }, StringSplitOptions.RemoveEmptyEntries );
-            // An owner id without a '/' makes tab[1] throw, and an unknown type name makes
+            string[] ownerIdParts = OwnerId.Split( new char[] { '/' }, StringSplitOptions.RemoveEmptyEntries );
+            // An owner id without a '/' makes ownerIdParts[1] throw, and an unknown type name makes
             // Enum.Parse throw.
-            ObjectType type = (ObjectType)Enum.Parse( typeof( ObjectType ), tab[0] );
-            int index = int.Parse( tab[1] );
+            ObjectType type = (ObjectType)Enum.Parse( typeof( ObjectType ), ownerIdParts[0] );
+            int index = int.Parse( ownerIdParts[1] );
 
             // The resource is looked up with index + 1, so the stored Index is assumed to be one
             // less than the instance id.
