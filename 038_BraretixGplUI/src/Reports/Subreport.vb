@@ -287,7 +287,7 @@ Public Class SubreportDataGridViewTable
     End Sub
 
     ''' <summary>
-    ''' This resets the state for a new print run: rows restart at 0, so the title prints again.
+    ''' This resets the state for a new print run: rows restart at 0 and the title prints again.
     ''' </summary>
     Public Overrides Sub Initailize()
         m_NextRowIndex = 0
