@@ -69,7 +69,7 @@ Public Class LightAndSunblindModuleConfigurator
 
    ''' <summary>
    ''' Clear the interface object flow layout panel
-   ''' For the moment, simply remove the controls from the ObjectFlowLayoutPanel
+   ''' For the moment, simply remove and dispose the controls of the ObjectFlowLayoutPanel
    ''' </summary>
    Private Sub ClearInterface()
       'Remove all the controls
