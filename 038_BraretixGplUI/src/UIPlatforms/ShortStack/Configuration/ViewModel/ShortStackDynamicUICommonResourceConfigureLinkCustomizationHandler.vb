@@ -60,7 +60,7 @@ Namespace UIPlatforms.ShortStack.Configuration.ViewModel
         Public Overrides Sub CustomizePropertyEditor(ByVal prop As ObjectProperty, ByVal editor As Network.Win.PropertyEditor)
             If MyBase.NotifyPropertyEditorCustomizing(prop, editor) Then
                 Dim commonNetworkToConfigure = CType(prop.Owner, ShortStackCommonResourceUserViewModel)
-                Dim linkConfigureCommonResource = New LinkLabel With {.AutoSize = True, .Cursor = Cursors.Hand, .Text = "Configure...", .Font = s_ConfigureLinkFont, .LinkColor = Drawing.Color.CornflowerBlue, .Enabled = True}
+                Dim linkConfigureCommonResource = New LinkLabel With {.AutoSize = True, .Cursor = Cursors.Hand, .Text = "Configure...", .Font = s_LinkFont, .LinkColor = Drawing.Color.CornflowerBlue, .Enabled = True}
                 ' The link is added in any case, but a click does something only for
                 ' CommonNetworkName.
                 If prop Is commonNetworkToConfigure.CommonNetworkName Then
@@ -91,7 +91,7 @@ Namespace UIPlatforms.ShortStack.Configuration.ViewModel
         Private m_CustomizedEditorInfos As New Dictionary(Of Network.Win.PropertyEditor, EditorCustomizationInfo)
 
         ' One font shared by every "Configure..." link.
-        Private Shared ReadOnly s_ConfigureLinkFont As New Drawing.Font("Tahoma", 8)
+        Private Shared ReadOnly s_LinkFont As New Drawing.Font("Tahoma", 8)
 
         Private Sub RegisterEditorCustomizationHandlers(ByVal editor As Network.Win.PropertyEditor, ByVal customizationInfo As EditorCustomizationInfo)
             AddHandler editor.Disposed, AddressOf OnCustomizedEditorsDisposed
