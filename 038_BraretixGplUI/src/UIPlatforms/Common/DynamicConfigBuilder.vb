@@ -556,7 +556,7 @@ Partial Public Class DynamicConfigBuilder
         End If
     End Sub
 
-    Private Sub utvObjects_DragLeave(sender As Object, e As EventArgs) Handles utvObjects.DragLeave, utvAssemblies.DragLeave
+    Private Sub treeView_DragLeave(sender As Object, e As EventArgs) Handles utvObjects.DragLeave, utvAssemblies.DragLeave
         Me.m_DrawFilter.ClearDropHighlight()
     End Sub
 
