@@ -1343,7 +1343,8 @@ Namespace Shapes.Blocks
                     End If
                 Next
 
-                ' The copy takes this block's output port formats, port visibility and collapsed state.
+                ' The copy takes this block's output port formats, port visibility and collapsed
+                ' state.
                 Dim state As BlockState = New BlockState(Me)
                 state.Restore(toBlock, BlockStateOptions.Formats Or BlockStateOptions.Visibility Or BlockStateOptions.Collapsibility)
             End If
