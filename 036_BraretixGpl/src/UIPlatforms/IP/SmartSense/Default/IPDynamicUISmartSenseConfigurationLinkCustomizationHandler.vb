@@ -53,7 +53,7 @@ Namespace UIPlatforms.IP.SmartSense.Default
 
     Private m_CustomizedEditorInfos As New Dictionary(Of PropertyEditor, EditorCustomizationInfo)
 
-    Private Shared ReadOnly m_ConfigureLinkFont As New System.Drawing.Font("Tahoma", 8.0F)
+    Private Shared ReadOnly s_LinkFont As New System.Drawing.Font("Tahoma", 8.0F)
 
     Private ReadOnly Property CustomizedEditorInfos As Dictionary(Of PropertyEditor, EditorCustomizationInfo)
       Get
@@ -97,7 +97,7 @@ Namespace UIPlatforms.IP.SmartSense.Default
       configureLabel.AutoSize = True
       configureLabel.Cursor = System.Windows.Forms.Cursors.Hand
       configureLabel.Text = "Configure..."
-      configureLabel.Font = m_ConfigureLinkFont
+      configureLabel.Font = s_LinkFont
       configureLabel.LinkColor = System.Drawing.Color.CornflowerBlue
       configureLabel.Enabled = moduleResource.GetConfigurationResource() IsNot Nothing
       AddHandler configureLabel.Click, Sub(clickSender, clickEvent) ConfigureSmartSenseConfigurationResource(moduleResource)
