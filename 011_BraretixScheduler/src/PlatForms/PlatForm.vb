@@ -600,7 +600,7 @@ Public MustInherit Class PlatForm
 	Public Sub CheckScheduleEditorKey(ByVal item As Schedule)
 		' Loads the event agent only when the schedule has a non-zero TypeCode and still has no
 		' EventAgentKey. A null item is ignored.
-		If (item Is Nothing OrElse Not String.IsNullOrEmpty(item.EventAgentKey) OrElse item.TypeCode = Model.Enums.ScheduleType.Null) Then
+		If (item Is Nothing OrElse Not String.IsNullOrEmpty(item.EventAgentKey) OrElse item.TypeCode = ScheduleType.Null) Then
 			Exit Sub
 		End If
 
