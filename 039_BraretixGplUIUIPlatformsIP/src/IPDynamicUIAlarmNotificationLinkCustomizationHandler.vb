@@ -54,9 +54,10 @@ Public Class IPDynamicUIAlarmNotificationLinkCustomizationHandler
         End Get
     End Property
 
-    Private m_CustomizedEditorInfos As New Dictionary(Of PropertyEditor, EditorCustomizationInfo)
     ' One font shared by every "Configure..." link.
     Private Shared ReadOnly s_LinkFont As New Font("Tahoma", 8)
+
+    Private m_CustomizedEditorInfos As New Dictionary(Of PropertyEditor, EditorCustomizationInfo)
     Private ReadOnly Property CustomizedEditorInfos As Dictionary(Of PropertyEditor, EditorCustomizationInfo)
         Get
             Return m_CustomizedEditorInfos
