@@ -1348,16 +1348,14 @@ Namespace IP2
 
         Private Sub CheckForSynchonizationFailures()
             SyncLock Me.m_ChangeDetectionManager.SynchronizationInfos.SyncRoot
-                ' Infos that completed before the form opened are checked at once, and pending
-                ' ones get a handler. Earlier failures are therefore still counted.
+                ' Pending infos get a handler first, and every info is checked at once. Earlier
+                ' failures are therefore still counted.
                 For Each syncInfo In Me.m_ChangeDetectionManager.SynchronizationInfos
 
-                    If syncInfo.Completed Then
-                        Me.CheckForSynchonizationFailure(syncInfo)
-                    Else
+                    If Not syncInfo.Completed Then
                         Me.RegisterSynchonizationInfoEventHandlers(syncInfo)
-                        Me.CheckForSynchonizationFailure(syncInfo)
                     End If
+                    Me.CheckForSynchonizationFailure(syncInfo)
                 Next
             End SyncLock
         End Sub
