@@ -35,7 +35,7 @@ Namespace Compatibility.IP2
 		Public Function ConvertNetworkValueToIP2(fromResource As BacnetIPNetworkValueResource, project As Project, platform As Platforms.Platform) As IP2BacnetNetworkValueResource
 			' The policy is resolved before the value is created, so a failed policy lookup or
 			' creation returns Nothing before any value resource exists.
-			Dim existingPolicies As List(Of IP2BacnetNetworkPolicyResource) = project.ResourceManager.GetResources(Of IP2BacnetNetworkPolicyResource)(True).ToList()
+			Dim existingPolicies As List(Of IP2BacnetNetworkPolicyResource) = project.ResourceManager.GetResources(Of IP2BacnetNetworkPolicyResource)(True)
 			Dim networkPolicy As IP2BacnetNetworkPolicyResource = Me.GetOrCreateIP2NetworkPolicyResource(fromResource, project)
 			If networkPolicy Is Nothing Then
 				Return Nothing
