@@ -185,8 +185,7 @@ Namespace Configuration.IP2.Synchronization
                 ' throws InvalidCastException here.
                 If DirectCast(resource, AdvancedConfigurableResource).ShouldConfigureDevice() Then
 
-                    ' Works on a copy, so removing unchanged requests leaves writeRequests intact
-                    ' for the comparison below.
+                    ' Works on a copy, so removing unchanged requests leaves writeRequests intact.
                     Dim filteredConfigurationsToWrite = New List(Of IP2ConfigurationRequest)(writeRequests)
 
                     ' Change detection only runs when overwriting is not forced and the device
