@@ -192,7 +192,7 @@ Namespace UI.UIPlatforms.IP.EnOcean
         Private Sub UltraComboEditor_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles m_UltraComboEditor.MouseDown
 
             ' A click anywhere on the editor toggles the tree. A first click opens it and a second
-            ' click closes it.
+            ' click closes it. A read-only editor is never opened.
             If m_SensorDropDownButton.IsDroppedDown Then
                 m_UltraComboEditor.CloseEditorButtonDropDowns()
             ElseIf Not m_UltraComboEditor.ReadOnly Then
