@@ -163,7 +163,7 @@ Public Class LastScreenPage
 
     ''' <summary>
     ''' The group result is the bitwise OR of its direct files' statuses; child files are not
-    ''' included. With no files the value stays 0.
+    ''' included. With no files the value stays None.
     ''' </summary>
     Private Function GetGroupStatus(group As TaskGroup) As LexiconConversionStatus
         Dim groupStatus As LexiconConversionStatus = LexiconConversionStatus.None
