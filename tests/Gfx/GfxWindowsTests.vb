@@ -48,10 +48,7 @@ Public Class GfxWindowsTests
     <Fact>
     Public Sub TheEnumerationsDialogOpenedOnAProjectEnumerationSelectsIt()
         Using main As New Forms.Main()
-            main.Show()
-            Application.DoEvents()
-            Dim app = CType(GetType(Forms.Main).GetField("m_MainUI", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(main), GplApplication)
-            app.CreateNewProject(False)
+            Dim app = ProjectPrintTests.StartWithNewProject(main)
             Dim speed As New CustomEnumerations.Enumeration("Speed")
             app.ProjectManager.Project.CustomEnumerations.Enumerations.Add(speed) ' a manager that holds enumerations and no group
             Using dialog As New UIPlatforms.ConfigureCustomEnumerations() With {.Application = app, .SelectedEnumeration = speed}
