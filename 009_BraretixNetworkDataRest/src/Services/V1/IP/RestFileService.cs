@@ -6,7 +6,6 @@ using Braretix.Network.Data.Rest.Requests;
 using System.Xml;
 using Braretix.Network.Data.Services;
 using Braretix.Shared.Xml;
-using RestSharp;
 
 namespace Braretix.Network.Data.Rest.Services.V1.IP
 {

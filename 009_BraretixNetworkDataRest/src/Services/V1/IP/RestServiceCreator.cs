@@ -1,7 +1,6 @@
 using System;
 using System.Net;
 using Braretix.Network.Data.Rest.Requests.V1;
-using RestSharp;
 using System.Xml;
 
 namespace Braretix.Network.Data.Rest.Services.V1.IP
