@@ -23,8 +23,8 @@ Namespace Model.Data.Lon
         End Sub
 
         Public Sub New(ByVal value As Network.Data.Bacnet.DateRange, ByVal offset As Integer)
-            ' Both dates must already be LonDateInfo, or DirectCast throws InvalidCastException.
-            Me.New(DirectCast(value.StartDate, LonDateInfo), DirectCast(value.EndDate, LonDateInfo))
+            ' Each end is copied into a LonDateInfo, whatever date type the range holds.
+            Me.New(New LonDateInfo(value.StartDate), New LonDateInfo(value.EndDate))
         End Sub
 
         Public Sub New(ByVal value As Byte(), ByVal offset As Integer)
