@@ -205,7 +205,7 @@ Namespace UI.Items
 
         Public Function GetNumericValue() As Double
             If Braretix.Scheduler.Tool.RunTime.IsValidTypeKey(OwnerIdentifierId, Key) Then
-                Return CDbl(Braretix.Scheduler.Tool.Convert.ToValue(Subject, Braretix.Scheduler.Tool.RunTime.EventAgents(0)(Key).GetValueType))
+                Return CDbl(Braretix.Scheduler.Tool.Convert.ToValue(Subject, Braretix.Scheduler.Tool.RunTime.EventAgents(OwnerIdentifierId)(Key).GetValueType))
             Else
                 If IsNumeric(Subject) Then
                     ' The number is parsed as a Single and then widened. For example, "0.1"
