@@ -72,7 +72,7 @@ Namespace Model.Data.Lon
                 [Date] = New LonDateInfo(value.Date)
                 DataType = Enums.RecurringType.Date
             ElseIf (value.DateRange IsNot Nothing) Then
-                DateRange = New LonDateRange(value.DateRange.StartDate, value.DateRange.EndDate)
+                DateRange = New LonDateRange(value.DateRange, 0)
                 DataType = Enums.RecurringType.DateRange
             Else
                 ' BinaryData is read from its start, at offset 0.
