@@ -41,8 +41,8 @@ namespace Braretix.Emulator.Device.Bacnet
 
         /// <summary>
         /// Returns the cached object or creates a new one. The autoCreate flag is never read, so a
-        /// missing object is always created. Types not in the switch leave obj null and throw at
-        /// the Name assignment.
+        /// missing object is always created. Types not in the switch throw a BACnet
+        /// unsupported-object-type error.
         /// </summary>
         public StandardBacnetObject GetObject(ObjectIdentifier identifier, bool autoCreate)
         {
@@ -133,6 +133,8 @@ namespace Braretix.Emulator.Device.Bacnet
                 case ObjectType.File:
                     obj = new DeviceFile(null, identifier);
                     break;
+                default:
+                    throw new Braretix.Network.Data.Bacnet.BcpProtocol.FieldBus.FieldBusTransactionException($"Object type '{identifier.ObjectType}' is not supported.", ErrorClass.Object, ErrorCode.UnsupportedObjectType);
             }
 
             // Default name such as "ANALOG_INPUT 3", built from the enum name and the instance
