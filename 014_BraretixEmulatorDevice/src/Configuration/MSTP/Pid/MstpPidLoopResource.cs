@@ -26,6 +26,11 @@ namespace Braretix.Emulator.Device.Configuration.MSTP.Pid
     public class MstpPidLoopResource : BasePidLoopResource, IMemoryElementReadableResource, IMemoryElementWritableResource
     {
         /// <summary>
+        /// The force-COV flag, kept as written and read back as 0 or 1.
+        /// </summary>
+        private bool m_ForceCov;
+
+        /// <summary>
         /// Exposes the PID loop engine's properties as memory slots; most reads and writes pass
         /// straight through to the engine.
         /// </summary>
@@ -61,6 +66,8 @@ namespace Braretix.Emulator.Device.Configuration.MSTP.Pid
                     // Unlike the other cases, this is not null-guarded, so it throws if the
                     // standard object is missing.
                     return Convert.ToSingle(Helper.Instance.GetBitMaskValue(StandardObject.StatusFlags));
+                case BacnetMstpMemoryElement.LoopForceCov:
+                    return Convert.ToSingle(m_ForceCov);
                 case BacnetMstpMemoryElement.LoopIntegralTime:
                     return PidLoopEngine.GetValue(PropertyType.IntegralTime);
                 case BacnetMstpMemoryElement.LoopManipulatedVariable:
@@ -129,6 +136,9 @@ namespace Braretix.Emulator.Device.Configuration.MSTP.Pid
                     break;
                 case BacnetMstpMemoryElement.LoopFeadback:
                     PidLoopEngine.SetValue(PropertyType.Feedback, value);
+                    break;
+                case BacnetMstpMemoryElement.LoopForceCov:
+                    m_ForceCov = Convert.ToBoolean(value);
                     break;
                 case BacnetMstpMemoryElement.LoopIntegralTime:
                     PidLoopEngine.SetValue(PropertyType.IntegralTime, value);
