@@ -45,6 +45,11 @@ namespace Braretix.Emulator.Device.Configuration.IP.Pid
     [SupportedEmulator(typeof(IPDeviceEmulator))]
     public class IPPidLoopResource : BasePidLoopResource, IMemoryElementReadableResource, IMemoryElementWritableResource, ITrendable
     {
+        /// <summary>
+        /// The force-COV flag, kept as written and read back as 0 or 1.
+        /// </summary>
+        private bool m_ForceCov;
+
         // Always false here, so MonitorCOV never starts a wait; a subclass must override this for
         // change-of-value notifications to run.
         protected virtual bool IsCOVEnabled
@@ -128,6 +133,8 @@ namespace Braretix.Emulator.Device.Configuration.IP.Pid
                 case IPMemoryElement.LoopFlag:
                     return Convert.ToSingle(
                         Model.Helper.Instance.GetBitMaskValue<StatusFlags>(StandardObject.StatusFlags));
+                case IPMemoryElement.LoopForceCov:
+                    return Convert.ToSingle(m_ForceCov);
                 case IPMemoryElement.LoopIntegralTime:
                     return PidLoopEngine.GetValue(PropertyType.IntegralTime);
                 case IPMemoryElement.LoopManipulatedVariable:
@@ -218,6 +225,9 @@ namespace Braretix.Emulator.Device.Configuration.IP.Pid
                     break;
                 case IPMemoryElement.LoopFeadback:
                     PidLoopEngine.SetValue(PropertyType.Feedback, value);
+                    break;
+                case IPMemoryElement.LoopForceCov:
+                    m_ForceCov = Convert.ToBoolean(value);
                     break;
                 case IPMemoryElement.LoopIntegralTime:
                     PidLoopEngine.SetValue(PropertyType.IntegralTime, value);
