@@ -17,13 +17,13 @@ Public Class EnumTreeNode
   Private m_Scope As FileScope
   Private m_Index As Integer
   ''' <summary>
-  ''' Member cache keyed by raw member index. LoadMembers fills it together with m_MemberList, but
-  ''' the enumeration constructor and AddMember fill only this dictionary.
+  ''' Member cache keyed by raw member index. LoadMembers and the enumeration constructor fill it
+  ''' together with m_MemberList, but AddMember fills only this dictionary.
   ''' </summary>
   Private m_Members As New Dictionary(Of Integer, EnumMemberInfo)
   ''' <summary>
-  ''' Ordered copy of the members as DrfManager returned them. AssignMinimumValue picks from it by
-  ''' position.
+  ''' Ordered copy of the members as DrfManager or the given enumeration returned them.
+  ''' AssignMinimumValue picks from it by position.
   ''' </summary>
   Private m_MemberList As New List(Of EnumMemberInfo)
   Private m_ValidateNumericValues As Boolean = True
@@ -118,7 +118,7 @@ Public Class EnumTreeNode
     Get
       PerformInitialRefreshValue()
       ' The Int64 read is narrowed to Integer on return, and no scale is applied.
-      Return BinaryConverter.ToInt64(RawValueHolder.GetBytes(Me.ByteOffset, NodeInfo.Size))
+      Return BinaryConverter.ToInt64(RawValueHolder.GetBytes(Me.ByteOffset, NodeInfo.Size), 0, NodeInfo.Size, Endianness.BigEndian)
     End Get
     Set(value As Integer)
       SetValue(value)
@@ -218,6 +218,7 @@ Public Class EnumTreeNode
     If enumeration IsNot Nothing Then
       For Each member As KeyValuePair(Of Integer, EnumMemberInfo) In enumeration.Members
         m_Members.Add(member.Key, member.Value)
+        m_MemberList.Add(member.Value)
       Next
     End If
   End Sub
