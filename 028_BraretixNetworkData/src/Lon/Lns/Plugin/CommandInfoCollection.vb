@@ -145,11 +145,9 @@ Namespace Lon.Lns.Plugin
             Me.AddMainMethodArgument("Name", commandName)
             Me.AddMainMethodArgument("PluginActiveXName", owner, "ActiveXName", Nothing)
             Me.AddMainMethodArgument("LnsObjectClassId", classId)
-            ' Description is registered only when non-empty. The shorter constructors pass
-            ' String.Empty, so they add no "Description" entry.
-            If Not String.IsNullOrEmpty(description) Then
-                Me.AddNewObjectProperty("Description", description, Nothing)
-            End If
+            ' Description is registered even when empty (the shorter constructors pass
+            ' String.Empty), so it can be read and set later.
+            Me.AddNewObjectProperty("Description", description, Nothing)
             ' Manufacturer ID and version refer to the plug-in's properties instead of holding
             ' copies.
             Me.AddNewObjectProperty("ManufacturerId", Nothing, owner, "ManufacturerId", Nothing)
