@@ -29,5 +29,20 @@ Namespace Lon.Xif
         Public Overrides Function GetLine() As String
             Return Me(0).Value.ToString
         End Function
+        ''' <summary>
+        ''' The line has no field enum (Type), so its one field is written, read and copied
+        ''' directly; being constant, that field writes, reads and copies nothing.
+        ''' </summary>
+        Public Overrides Sub WriteXml(writer As System.Xml.XmlWriter)
+            If Not Enabled Then Return
+            OnCommandingAction()
+            Me(0).WriteXml(writer)
+        End Sub
+        Public Overrides Sub ReadXml(value As System.Xml.XmlElement)
+            Me(0).ReadXml(value)
+        End Sub
+        Public Overrides Sub Copy(value As Line)
+            Me(0).Copy(value(0))
+        End Sub
     End Class
 End Namespace
