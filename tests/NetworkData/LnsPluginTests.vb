@@ -31,4 +31,16 @@ Public Class LnsPluginTests
         Assert.Empty(plugin.Commands.DeviceCommands)
     End Sub
 
+    <Fact>
+    Public Sub CommandWithoutDescriptionIsCopiedToAnotherPlugin()
+        Dim plugin As New DevicePluginInfo(Nothing)
+        plugin.AddCommand("Device", LnsClassId.AppDevice, CommandId.Configure, True, DeviceScope.Device)
+        Dim other As New DevicePluginInfo(Nothing)
+
+        Dim copy = CType(plugin.Commands(0).Clone(other), CommandInfo)
+
+        Assert.Equal("Device", copy.Name)
+        Assert.Same(copy, other.Commands.DeviceCommands(0))
+    End Sub
+
 End Class
