@@ -71,4 +71,25 @@ Public Class XifFileTests
         Assert.Equal(105, read.NetworkVariables(0).TypeIndex)
     End Sub
 
+    <Fact>
+    Public Sub HeaderLinesWrittenToXmlAreReadBack()
+        ' As the firmware XML holds them: without the lines the file gives itself, with the constant blank and end lines.
+        Dim source As New XifFile()
+        source.HeaderLines.SetLinesAvailabilities(New Integer() {XifHeadLine.CopyrightInfo, XifHeadLine.ProgramID, XifHeadLine.OptionalCopyrightInfo, XifHeadLine.FileDescription}, False)
+        source.HeaderLines(XifHeadLine.DeviceGeneral).Value(DeviceGeneralParameters.NonEcsDomainNumber) = 1
+        Dim text As New StringWriter()
+        Using writer As New System.Xml.XmlTextWriter(text)
+            writer.WriteStartElement("Firmware")
+            source.HeaderLines.WriteXml(writer, "Lines", "Line")
+            writer.WriteEndElement()
+        End Using
+        Dim document As New System.Xml.XmlDocument()
+        document.LoadXml(text.ToString())
+
+        Dim read As New XifFile()
+        read.HeaderLines.ReadXml(document.DocumentElement, "Lines", "Line")
+
+        Assert.Equal(1, CInt(read.HeaderLines(XifHeadLine.DeviceGeneral).Value(DeviceGeneralParameters.NonEcsDomainNumber)))
+    End Sub
+
 End Class
