@@ -76,7 +76,7 @@ Namespace CodeLibrary
 		Public Overrides Sub MoveTo(ByVal newNode As CodeLibraryNode)
 
 			Dim oldPath As String = Path
-			Dim newPath As String = IO.Path.Combine(newNode.Path, Name)
+			Dim newPath As String = IO.Path.Combine(If(newNode Is Nothing, Me.CodeLibrary.Path, newNode.Path), Name)
 
 			' The old path is gone after the move, so the overridden Remove reached through
 			' MyBase.MoveTo finds nothing to delete. If the move throws, the tree is unchanged.
