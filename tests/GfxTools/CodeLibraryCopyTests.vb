@@ -1,6 +1,6 @@
 Imports Braretix.Gpl.Model.CodeLibrary
 
-''' <summary>The code library (032): a project link copied into the folder that already holds its file.</summary>
+''' <summary>The code library (032): a project link copied into the folder that already holds its file, a folder moved to the root.</summary>
 Public Class CodeLibraryCopyTests
 
     <Fact>
@@ -14,6 +14,20 @@ Public Class CodeLibraryCopyTests
             Assert.Throws(Of IOException)(Function() link.CopyTo(folder))
             ' No second node stands for the same file: removing one would delete the original.
             Assert.Same(link, Assert.Single(folder.Nodes))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub AFolderMovedToTheLibraryRootLandsThereOnDiskAndInTheTree()
+        Using root As New TempFolder()
+            Directory.CreateDirectory(Path.Combine(root.Path, "Pumps", "Valves"))
+            Dim library As New CodeLibrary(root.Path)
+            Dim valves = library.Nodes("Pumps").Nodes("Valves")
+
+            valves.MoveTo(Nothing)
+
+            Assert.Same(library, valves.Parent)
+            Assert.True(Directory.Exists(Path.Combine(root.Path, "Valves")))
         End Using
     End Sub
 
