@@ -776,7 +776,7 @@ Public Class DrawingClassGenerator
             If exportedPort IsNot Nothing Then
                 m_Output.AppendLine("            " + FormatWord(varName) + ".CreateExportedInput(""" + exportedPort.Name + """, PortType." + exportedPort.Type.ToString() + ", New Point(" + exportedPort.Location.X.ToString() + ", " + exportedPort.Location.Y.ToString() + "))")
 
-                ' ValueWhenDisconnected writes neither ConnectionType nor OptionalValue.
+                ' Automatic, the default, writes neither ConnectionType nor OptionalValue.
                 If exportedPort.ConnectionType <> ExportedInputConnectionType.Automatic Then
                     m_Output.AppendLine("            CType(" + FormatWord(varName) + ".InputPorts(""" + exportedPort.Name + """), ExportedInputPort).ConnectionType = ExportedInputConnectionType." + exportedPort.ConnectionType.ToString())
                     m_Output.AppendLine("            CType(" + FormatWord(varName) + ".InputPorts(""" + exportedPort.Name + """), ExportedInputPort).OptionalValue = " + Me.GetStringForObjectConstruction(exportedPort.OptionalValue))
