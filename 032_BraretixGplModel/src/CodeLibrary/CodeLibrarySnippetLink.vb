@@ -136,7 +136,7 @@ Namespace CodeLibrary
 
 			' The file keeps its name in the target folder. A failed move throws before the tree
 			' changes.
-			Dim newPath As String = IO.Path.Combine(newNode.Path, IO.Path.GetFileName(FileName))
+			Dim newPath As String = IO.Path.Combine(If(newNode Is Nothing, Me.CodeLibrary.Path, newNode.Path), IO.Path.GetFileName(FileName))
 
 			If IO.File.Exists(Path) Then
 				IO.File.Move(Path, newPath)
