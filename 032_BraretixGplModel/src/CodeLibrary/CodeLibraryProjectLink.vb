@@ -134,7 +134,7 @@ Namespace CodeLibrary
 
 			' The file keeps its name in the target folder. It is moved before the tree changes,
 			' so a failed move leaves the tree unchanged.
-			Dim newPath As String = IO.Path.Combine(newNode.Path, IO.Path.GetFileName(FileName))
+			Dim newPath As String = IO.Path.Combine(If(newNode Is Nothing, Me.CodeLibrary.Path, newNode.Path), IO.Path.GetFileName(FileName))
 
 			If IO.File.Exists(Path) Then
 				IO.File.Move(Path, newPath)
