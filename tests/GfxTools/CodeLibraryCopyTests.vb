@@ -1,6 +1,6 @@
 Imports Braretix.Gpl.Model.CodeLibrary
 
-''' <summary>The code library (032): a project link copied into the folder that already holds its file, a folder moved to the root.</summary>
+''' <summary>The code library (032): a project link copied into the folder that already holds its file, a folder and links moved to the root.</summary>
 Public Class CodeLibraryCopyTests
 
     <Fact>
@@ -28,6 +28,13 @@ Public Class CodeLibraryCopyTests
 
             Assert.Same(library, valves.Parent)
             Assert.True(Directory.Exists(Path.Combine(root.Path, "Valves")))
+            ' Links moved to the root take their files there too
+            For Each link As CodeLibraryNode In {New CodeLibraryProjectLink("Demo.gpi"), New CodeLibrarySnippetLink("Demo.spt")}
+                library.Nodes("Pumps").Nodes.Add(link)
+                File.WriteAllText(link.Path, "")
+                link.MoveTo(Nothing)
+                Assert.True(File.Exists(Path.Combine(root.Path, Path.GetFileName(link.Path))))
+            Next
         End Using
     End Sub
 
