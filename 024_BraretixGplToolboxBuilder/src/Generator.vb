@@ -315,6 +315,9 @@ Public Class Generator
             Return
         End If
         Dim formatter As New SoapFormatter
+        Dim binder As New ToolboxProjectBinder()
+        formatter.Binder = binder
+        formatter.SurrogateSelector = binder
         Using fs As New FileStream(filename, FileMode.Open, FileAccess.Read)
             Me.SetToolboxProject(DirectCast(formatter.Deserialize(fs), Braretix.Gpl.ToolboxBuilder.Model.Component))
         End Using
@@ -915,6 +918,53 @@ Public Class Generator
     End Function
 
     Private Delegate Sub BuildOutputDataReceivedEventHandler(ByVal sender As Object, ByVal e As DataReceivedEventArgs)
+
+    ''' <summary>
+    ''' A toolbox project file may create only the toolbox model's own types and the framework's
+    ''' primitives and strings its values are saved as, and arrays of these. Any other type named
+    ''' in the file stops the opening. Types are checked as they are bound by name and again as
+    ''' each object is read, as Mono binds the framework's own types without the binder.
+    ''' </summary>
+    Private Class ToolboxProjectBinder
+        Inherits System.Runtime.Serialization.SerializationBinder
+        Implements System.Runtime.Serialization.ISurrogateSelector
+
+        Public Overrides Function BindToType(ByVal assemblyName As String, ByVal typeName As String) As Type
+            Dim foundType As Type = Nothing
+            Select Case New AssemblyName(assemblyName).Name
+                Case GetType(Model.Component).Assembly.GetName().Name
+                    foundType = GetType(Model.Component).Assembly.GetType(typeName)
+                Case GetType(Object).Assembly.GetName().Name
+                    foundType = GetType(Object).Assembly.GetType(typeName)
+            End Select
+            Return CheckType(foundType, typeName)
+        End Function
+
+        Public Function GetSurrogate(ByVal type As Type, ByVal context As System.Runtime.Serialization.StreamingContext, ByRef selector As System.Runtime.Serialization.ISurrogateSelector) As System.Runtime.Serialization.ISerializationSurrogate Implements System.Runtime.Serialization.ISurrogateSelector.GetSurrogate
+            CheckType(type, type.FullName)
+            selector = Nothing
+            Return Nothing
+        End Function
+
+        Public Sub ChainSelector(ByVal selector As System.Runtime.Serialization.ISurrogateSelector) Implements System.Runtime.Serialization.ISurrogateSelector.ChainSelector
+            Throw New NotSupportedException()
+        End Sub
+
+        Public Function GetNextSelector() As System.Runtime.Serialization.ISurrogateSelector Implements System.Runtime.Serialization.ISurrogateSelector.GetNextSelector
+            Return Nothing
+        End Function
+
+        Private Shared Function CheckType(ByVal type As Type, ByVal typeName As String) As Type
+            Dim elementType As Type = type
+            While elementType IsNot Nothing AndAlso elementType.IsArray
+                elementType = elementType.GetElementType()
+            End While
+            If elementType Is Nothing OrElse Not (elementType.Assembly Is GetType(Model.Component).Assembly OrElse elementType.IsPrimitive OrElse elementType Is GetType(String)) Then
+                Throw New System.Runtime.Serialization.SerializationException("The file is not a toolbox project: it holds the type " & typeName & ".")
+            End If
+            Return type
+        End Function
+    End Class
 
 #End Region
 
