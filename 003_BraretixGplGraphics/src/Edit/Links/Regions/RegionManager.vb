@@ -243,7 +243,7 @@ Partial Public Class RegionManager
           Next
         End If
       Next
-      items.Clear()
+      If items IsNot shape.OutputRegionCollection Then items.Clear()
       items = _items
     End While
     Me.DrawRegions(g, list)
@@ -262,7 +262,7 @@ Partial Public Class RegionManager
           Next
         End If
       Next
-      items.Clear()
+      If items IsNot shape.InputRegionCollection Then items.Clear()
       items = _items
     End While
     Me.DrawRegions(g, list)
@@ -281,7 +281,7 @@ Partial Public Class RegionManager
           Next
         End If
       Next
-      items.Clear()
+      If items IsNot shape.OutputRegionCollection Then items.Clear()
       items = _items
     End While
     Me.DrawRegions(g, list)
