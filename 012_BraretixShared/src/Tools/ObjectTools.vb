@@ -192,12 +192,13 @@ Namespace Tools
 
             For Each filterElementMatch As Match In filterMatches
                 ' The property path is relative to the item being tested; "This" designates the
-                ' item itself, so "This = 5" filters a list of numbers.
-                Dim filterProperty As Object = GetObjectFromPropertyPath(fromObject, filterElementMatch.Groups("PropertyName").Value)
+                ' item itself, so "This = 5" filters a list of numbers. A term that cannot change
+                ' the result (after "and" while it is false, after "or" while it is true) is not read.
+                Dim filterProperty As Object = If(filterFits <> useAndOperator, Nothing, GetObjectFromPropertyPath(fromObject, filterElementMatch.Groups("PropertyName").Value))
                 ' Every double quote is stripped from the value, so quotes only group text
                 ' containing spaces or slashes, and a quote character itself can never be
                 ' compared.
-                Dim expressionFits As Boolean = IsValueFits(filterProperty, filterElementMatch.Groups("Value").Value.Replace("""", ""), filterElementMatch.Groups("Operator").Value, caseSensitive)
+                Dim expressionFits As Boolean = filterFits <> useAndOperator OrElse IsValueFits(filterProperty, filterElementMatch.Groups("Value").Value.Replace("""", ""), filterElementMatch.Groups("Operator").Value, caseSensitive)
 
                 If useAndOperator = True Then
                     ' Only one false value evaluation is enough to reduce the filter match value to false.
@@ -209,9 +210,6 @@ Namespace Tools
 
                 If filterElementMatch.Groups("LogicalOp").Success Then
                     useAndOperator = String.Equals(filterElementMatch.Groups("LogicalOp").Value, "and", StringComparison.InvariantCultureIgnoreCase)
-                    ' Stops the evaluation as soon as the result can no longer change.
-                    If filterFits = False And useAndOperator Then Exit For
-                    If filterFits = True AndAlso Not useAndOperator Then Exit For
                 End If
             Next
 
