@@ -26,9 +26,9 @@ Namespace Serialization.Xml
         Public Overrides Sub Write(writer As ObjectWriter, currentNode As XmlNode, context As ArrayContext)
             Dim separator As String
             Dim nodeName As String
-            ' In a typed array the items are comma-joined text, so a null adds no element, only a
-            ' separator when text already exists.
-            If context IsNot Nothing AndAlso context.IsArrayTyped Then
+            ' In a typed array of references the items are comma-joined text, so a null adds no
+            ' element, only a separator when text already exists.
+            If context IsNot Nothing AndAlso context.IsArrayTyped AndAlso ArrayContext.GetArrayElementValue(context.ArrayType) = ArrayContext.ArrayElementReference Then
                 separator = If(currentNode.InnerText.Length > 0, ",", String.Empty)
                 currentNode.InnerText &= separator
             Else
