@@ -78,9 +78,9 @@ Namespace Properties
 		End Sub
 
 		Public Overrides Function Validate(prop As ObjectProperty, value As Object) As Object
-			' A property without an owner, a Nothing value or a non-string value is returned
-			' unchanged. None of these reaches the trim or the empty check.
-			If prop.Owner Is Nothing OrElse value Is Nothing OrElse Not (TypeOf value Is String) Then
+			' A property without an owner or a non-string value is returned unchanged. Neither
+			' reaches the trim or the empty check; a Nothing value counts as empty text.
+			If prop.Owner Is Nothing OrElse (value IsNot Nothing AndAlso Not (TypeOf value Is String)) Then
 				Return value
 			End If
 
