@@ -118,13 +118,13 @@ Namespace Properties
         ''' <returns>
         ''' A new collection containing elements with a value of type P.
         ''' </returns>
-        Public Function ToCollectionOfValueType(Of P)() As ObjectPropertyCollection(Of P)
-            Dim col As New ObjectPropertyCollection(Of P)
+        Public Function ToCollectionOfValueType(Of P)() As ObjectPropertyCollection(Of T)
+            Dim col As New ObjectPropertyCollection(Of T)
             For Each element As Object In Me
                 ' Selection is by each property's declared ValueType, not by its current Value. A
                 ' property whose Value is Nothing still qualifies.
                 If TypeOf element Is ObjectProperty AndAlso GetType(P).IsAssignableFrom(DirectCast(element, ObjectProperty).ValueType) Then
-                    col.Add(CType(element, P))
+                    col.Add(CType(element, T))
                 End If
             Next
             Return col
@@ -139,9 +139,9 @@ Namespace Properties
         ''' <returns>
         ''' A new read only collection containing elements with a value of type P.
         ''' </returns>
-        Public Function ToReadOnlyCollectionOfValueType(Of P)() As System.Collections.ObjectModel.ReadOnlyCollection(Of P)
+        Public Function ToReadOnlyCollectionOfValueType(Of P)() As System.Collections.ObjectModel.ReadOnlyCollection(Of T)
             ' Also a snapshot, built over a fresh copy at call time.
-            Return New System.Collections.ObjectModel.ReadOnlyCollection(Of P)(ToCollectionOfValueType(Of P)())
+            Return New System.Collections.ObjectModel.ReadOnlyCollection(Of T)(ToCollectionOfValueType(Of P)())
         End Function
 
         ''' <summary>
