@@ -292,6 +292,14 @@ Public Class SharedTests
         Assert.Throws(Of ArgumentException)(Sub() pump.Name.Value = "fan")
     End Sub
 
+    <Fact>
+    Public Sub EnumMemberNameRefusesNothingAsItRefusesEmptyText()
+        Dim member As New Braretix.Gpl.Model.Configuration.Variables.VariableEnumMember("Low", 0)
+
+        Assert.Throws(Of ArgumentException)(Sub() member.Name.Value = Nothing)
+        Assert.Equal("Low", member.Name.Value)
+    End Sub
+
 #End Region
 
 End Class
