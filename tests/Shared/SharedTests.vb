@@ -300,6 +300,15 @@ Public Class SharedTests
         Assert.Equal("Low", member.Name.Value)
     End Sub
 
+    <Fact>
+    Public Sub PropertiesHoldingTextAreCollectedByTheirValueType()
+        Dim pump As New Component("Pump")
+
+        Dim texts = pump.Properties.ToCollectionOfValueType(Of String)()
+
+        Assert.Equal({"Name"}, texts.Cast(Of ObjectProperty)().Select(Function(p) p.Name).ToArray())
+    End Sub
+
 #End Region
 
 End Class
