@@ -56,4 +56,22 @@ Public Class SharedToolsTests
         Assert.Equal(Distance.Far, copy.Length)
     End Sub
 
+    <Serializable>
+    Public Class Labels
+        Public Texts As String()
+    End Class
+
+    <Fact>
+    Public Sub XmlFormatterRoundTripKeepsATextArrayWithAnEmptySlot()
+        Dim formatter As New Braretix.Shared.Serialization.Xml.XmlFormatter(False)
+        Dim copy As Labels
+        Using stream As New MemoryStream()
+            formatter.Serialize(stream, New Labels With {.Texts = {"Hall", Nothing, "Roof"}})
+            stream.Position = 0
+            copy = DirectCast(formatter.Deserialize(stream), Labels)
+        End Using
+
+        Assert.Equal(New String() {"Hall", Nothing, "Roof"}, copy.Texts)
+    End Sub
+
 End Class
