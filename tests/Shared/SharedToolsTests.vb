@@ -74,4 +74,14 @@ Public Class SharedToolsTests
         Assert.Equal(New String() {"Hall", Nothing, "Roof"}, copy.Texts)
     End Sub
 
+    <Fact>
+    Public Sub FilterReadLeftToRightLetsALaterOrTermMatch()
+        Dim rooms As New Braretix.Shared.Collections.PowerList(Of String)
+        rooms.AddRange({"Hall", "Roof"})
+
+        Dim found = rooms.FindAll("This = Hall and This = Cellar or This = Roof")
+
+        Assert.Equal({"Roof"}, found.ToArray())
+    End Sub
+
 End Class
