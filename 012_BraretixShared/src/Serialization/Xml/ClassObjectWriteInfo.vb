@@ -37,7 +37,7 @@ Namespace Serialization.Xml
                 WriteChildren(writer, newNode)
             ElseIf context IsNot Nothing AndAlso context.IsArrayTyped Then
                 ' Typed arrays hold their references as comma-separated ids.
-                currentNode.InnerText &= If(currentNode.InnerText.Length > 0, ArrayContext.ArrayReferenceSeparator, String.Empty) & CStr(Id)
+                currentNode.InnerText &= If(currentNode.HasChildNodes, ArrayContext.ArrayReferenceSeparator, String.Empty) & CStr(Id)
             Else
                 Dim newNode As XmlElement = writer.Document.CreateElement(If(context IsNot Nothing, ArrayContext.ArrayElementReference, Name))
                 newNode.SetAttribute("ref", CStr(Id))
