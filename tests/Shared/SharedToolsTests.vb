@@ -59,19 +59,22 @@ Public Class SharedToolsTests
     <Serializable>
     Public Class Labels
         Public Texts As String()
+        Public Parts As Labels()
     End Class
 
     <Fact>
-    Public Sub XmlFormatterRoundTripKeepsATextArrayWithAnEmptySlot()
+    Public Sub XmlFormatterRoundTripKeepsArraysWithAnEmptySlot()
         Dim formatter As New Braretix.Shared.Serialization.Xml.XmlFormatter(False)
         Dim copy As Labels
         Using stream As New MemoryStream()
-            formatter.Serialize(stream, New Labels With {.Texts = {"Hall", Nothing, "Roof"}})
+            formatter.Serialize(stream, New Labels With {.Texts = {"Hall", Nothing, "Roof"}, .Parts = {Nothing, New Labels()}})
             stream.Position = 0
             copy = DirectCast(formatter.Deserialize(stream), Labels)
         End Using
 
         Assert.Equal(New String() {"Hall", Nothing, "Roof"}, copy.Texts)
+        Assert.Null(copy.Parts(0))
+        Assert.NotNull(copy.Parts(1))
     End Sub
 
     <Fact>
