@@ -240,7 +240,7 @@ Namespace Model.Data
             Dim typeName As String = Text.ReadXmlAttribute(valueElement, "TypeValueName")
             ' TypeIndex 0 or NotDefined gives an empty value. Otherwise the type comes from the
             ' schedule first, then from TypeValueName, and last from the index itself.
-            If m_Index <> 0 AndAlso m_Index <> ScheduleType.NotDefined Then
+            If m_Index <> ScheduleType.Null AndAlso m_Index <> ScheduleType.NotDefined Then
                 If Schedule.TypeCode <> ScheduleType.Null Then
                     systemType = Schedule.Type
                 Else
