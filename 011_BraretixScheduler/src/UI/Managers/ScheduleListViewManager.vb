@@ -248,7 +248,7 @@ Public Class ScheduleListViewManager
     Private Function IsDataConvertible(ByVal value As Schedule) As Boolean
         ' A missing schedule, an empty agent key or a zero TypeCode means no conversion is
         ' possible.
-        Return value IsNot Nothing AndAlso Not String.IsNullOrEmpty(value.EventAgentKey) AndAlso value.TypeCode <> 0
+        Return value IsNot Nothing AndAlso Not String.IsNullOrEmpty(value.EventAgentKey) AndAlso value.TypeCode <> ScheduleType.Null
     End Function
 
     Protected Overrides Sub Dispose(ByVal disposing As Boolean)
