@@ -29,7 +29,7 @@ Namespace Serialization.Xml
             ' In a typed array of references the items are comma-joined text, so a null adds no
             ' element, only a separator after an earlier item, so a leading null keeps its slot.
             If context IsNot Nothing AndAlso context.IsArrayTyped AndAlso ArrayContext.GetArrayElementValue(context.ArrayType) = ArrayContext.ArrayElementReference Then
-                separator = If(currentNode.HasChildNodes, ",", String.Empty)
+                separator = If(currentNode.HasChildNodes, ArrayContext.ArrayReferenceSeparator, String.Empty)
                 currentNode.InnerText &= separator
             Else
                 ' Elsewhere a null is an empty element, named "r" inside arrays.
