@@ -2,6 +2,7 @@ using Braretix.Emulator.Device.DeviceEmulators;
 using Braretix.Emulator.Device.Rest;
 using Braretix.Network.Data;
 using Braretix.Network.Data.Bacnet;
+using Braretix.Network.Data.Bacnet.BcpProtocol.FieldBus;
 using System.Collections.Generic;
 
 namespace Braretix.Emulator.Device.Bacnet
@@ -134,7 +135,7 @@ namespace Braretix.Emulator.Device.Bacnet
                     obj = new DeviceFile(null, identifier);
                     break;
                 default:
-                    throw new Braretix.Network.Data.Bacnet.BcpProtocol.FieldBus.FieldBusTransactionException($"Object type '{identifier.ObjectType}' is not supported.", ErrorClass.Object, ErrorCode.UnsupportedObjectType);
+                    throw new FieldBusTransactionException($"Object type '{identifier.ObjectType}' is not supported.", ErrorClass.Object, ErrorCode.UnsupportedObjectType);
             }
 
             // Default name such as "ANALOG_INPUT 3", built from the enum name and the instance
