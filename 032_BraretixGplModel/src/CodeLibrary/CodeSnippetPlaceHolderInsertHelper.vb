@@ -508,7 +508,7 @@ Namespace CodeLibrary
             ' the same resource type and index, or -1 if there is none. Example: A(T,3) then
             ' B(T,3) gives A -> -1 and B -> 0, so B later takes the index chosen for A.
             For Each prop As LimitedResourceProperty In Me.m_LimitedResourceProperties
-                If Not prop Is propToAdd AndAlso prop.ResourceType Is propToAdd.ResourceType AndAlso
+                If prop IsNot propToAdd AndAlso prop.ResourceType Is propToAdd.ResourceType AndAlso
                 prop.ResourceIndex = propToAdd.ResourceIndex Then
                     Me.m_PropertyDuplicatesIndex.Add(propToAdd, Me.m_LimitedResourceProperties.IndexOf(prop))
                     Exit Sub
