@@ -197,7 +197,7 @@ Namespace Configuration.ShortStack.Variables
 
             Dim queryPath As String
             If TypeOf item.Owner Is TreeNodeBase Then
-                queryPath = String.Format("{0}/{1}", GetTreeNodeDisplayPath(DirectCast(item.Owner, TreeNodeBase)), item.Name)
+                queryPath = String.Format("{0}/{1}", GetTreeNodeDisplayPath(item.Owner), item.Name)
             Else
                 queryPath = String.Format("{0}/{1}", DirectCast(item.OwnerEntity, INetworkObject).Path.Substring(DirectCast(DirectCast(item.OwnerEntity, INetworkObject).GetOwnerOfType(Of IDevice)(), INetworkObject).Path.Length + 1), item.Name)
             End If
