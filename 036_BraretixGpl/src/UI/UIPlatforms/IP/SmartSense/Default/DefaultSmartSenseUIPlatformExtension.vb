@@ -243,24 +243,24 @@ Namespace UI.UIPlatforms.IP.SmartSense.Default
 
       ' The keys of these actions must match the Case labels in OnAddSmartSenseComponent.
       mainRollingGroup.Actions.Add(New DisplayableObjectAction("AddSmartSenseSpaceTempDisplay",
-                                                   "Add Space Temperature Display",
-                                                   GplApplication.GetApplicationImage("Scene"),
-                                                   AddressOf OnAddSmartSenseComponent))
+                                                               "Add Space Temperature Display",
+                                                               GplApplication.GetApplicationImage("Scene"),
+                                                               AddressOf OnAddSmartSenseComponent))
 
       mainRollingGroup.Actions.Add(New DisplayableObjectAction("AddSmartSenseRelativeHumidityDisplay",
-                                                   "Add Relative Humidity Display",
-                                                   GplApplication.GetApplicationImage("Scene"),
-                                                   AddressOf OnAddSmartSenseComponent))
+                                                               "Add Relative Humidity Display",
+                                                               GplApplication.GetApplicationImage("Scene"),
+                                                               AddressOf OnAddSmartSenseComponent))
 
       mainRollingGroup.Actions.Add(New DisplayableObjectAction("AddSmartSenseCO2LevelDisplay",
-                                                   "Add CO2 Display",
-                                                   GplApplication.GetApplicationImage("Scene"),
-                                                   AddressOf OnAddSmartSenseComponent))
+                                                               "Add CO2 Display",
+                                                               GplApplication.GetApplicationImage("Scene"),
+                                                               AddressOf OnAddSmartSenseComponent))
 
       mainRollingGroup.Actions.Add(New DisplayableObjectAction("AddSmartSenseEnumDisplay",
-                                                   "Add Enumeration Display",
-                                                   GplApplication.GetApplicationImage("Scene"),
-                                                   AddressOf OnAddSmartSenseComponent))
+                                                               "Add Enumeration Display",
+                                                               GplApplication.GetApplicationImage("Scene"),
+                                                               AddressOf OnAddSmartSenseComponent))
 
       ' Add SmartSense sub group to configuration resource object
       displayableResource.DisplayableObjects.Add(mainRollingGroup)
