@@ -129,7 +129,7 @@ Namespace UIPlatforms.Common
         Public Function IsDynamicResource(resourceType As Type) As [Boolean]
             ' A type is dynamic only when bit 64 of its DefaultResourceModeAttribute mode is set.
             ' Types without the attribute are never dynamic.
-            Return If(resourceType.IsDefined(GetType(Braretix.Gpl.Model.Configuration.DefaultResourceModeAttribute), False), (CInt(CType(resourceType.GetCustomAttributes(GetType(Braretix.Gpl.Model.Configuration.DefaultResourceModeAttribute), False)(0), Braretix.Gpl.Model.Configuration.DefaultResourceModeAttribute).Mode) And ResourceMode.Dynamic) = ResourceMode.Dynamic, False)
+            Return If(resourceType.IsDefined(GetType(Braretix.Gpl.Model.Configuration.DefaultResourceModeAttribute), False), (CType(resourceType.GetCustomAttributes(GetType(Braretix.Gpl.Model.Configuration.DefaultResourceModeAttribute), False)(0), Braretix.Gpl.Model.Configuration.DefaultResourceModeAttribute).Mode And ResourceMode.Dynamic) = ResourceMode.Dynamic, False)
         End Function
 
         ''' <summary>
