@@ -33,6 +33,17 @@ Public Class GraphEditTests
             Using image As New Bitmap(edit.Width, edit.Height)
                 edit.DrawToBitmap(image, New Rectangle(Point.Empty, image.Size))
             End Using
+
+            Dim flags = Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic
+            Dim outputRegions = CType(GetType(Braretix.Gpl.Graphics.Shapes.Shape).GetProperty("OutputRegionCollection", flags).GetValue(edit.Shapes(0)), Braretix.Gpl.Graphics.Edit.Links.Regions.RegionCollection)
+            Dim count = outputRegions.Count
+            Assert.True(count > 0)
+            Dim manager = CType(GetType(Braretix.Gpl.Graphics.Shapes.Shape).GetProperty("GlobalManager", flags).GetValue(edit.Shapes(0)), Braretix.Gpl.Graphics.Edit.GlobalManager)
+            ' The regions below the source block's outputs are drawn; the block keeps the regions its links route through.
+            Using image As New Bitmap(edit.Width, edit.Height), g = System.Drawing.Graphics.FromImage(image)
+                GetType(Braretix.Gpl.Graphics.Edit.Links.Regions.RegionManager).GetMethod("DrawBottomOutputRegions", flags).Invoke(manager.RegionManager, {g, edit.Shapes(0)})
+            End Using
+            Assert.Equal(count, outputRegions.Count)
         End Using
     End Sub
 
@@ -57,34 +68,6 @@ Public Class GraphEditTests
             Assert.Equal(2, edit.Shapes.Count)
             Assert.Same(variable, edit.Shapes(0).LogicObject)
             Assert.Same(other, edit.Shapes(1).LogicObject)
-        End Using
-    End Sub
-
-    <Fact>
-    Public Sub DrawingTheRegionsBelowABlocksOutputsKeepsTheBlocksOutputRegions()
-        Dim sheet As New DrawingDocument("Sheet")
-        Dim source As New Absolute() With {.Location = New Point(100, 100)}
-        Dim target As New Absolute() With {.Location = New Point(400, 160)}
-        sheet.Shapes.Add(source)
-        sheet.Shapes.Add(target)
-        Assert.True(Block.CreateLink(CType(source.OutputPorts(0), IOutputPort), CType(target.InputPorts(0), IInputPort)))
-
-        Using form As New Form() With {.Size = New Size(800, 600)}, edit As New GraphEdit() With {.Dock = DockStyle.Fill}
-            form.Controls.Add(edit)
-            form.Show()
-            edit.Document = sheet
-            Application.DoEvents()
-
-            Dim flags = Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic
-            Dim outputRegions = CType(GetType(Braretix.Gpl.Graphics.Shapes.Shape).GetProperty("OutputRegionCollection", flags).GetValue(edit.Shapes(0)), Braretix.Gpl.Graphics.Edit.Links.Regions.RegionCollection)
-            Dim count = outputRegions.Count
-            Assert.True(count > 0)
-            Dim manager = CType(GetType(Braretix.Gpl.Graphics.Shapes.Shape).GetProperty("GlobalManager", flags).GetValue(edit.Shapes(0)), Braretix.Gpl.Graphics.Edit.GlobalManager)
-            ' The regions below the source block's outputs are drawn; the block keeps the regions its links route through.
-            Using image As New Bitmap(edit.Width, edit.Height), g = System.Drawing.Graphics.FromImage(image)
-                GetType(Braretix.Gpl.Graphics.Edit.Links.Regions.RegionManager).GetMethod("DrawBottomOutputRegions", flags).Invoke(manager.RegionManager, {g, edit.Shapes(0)})
-            End Using
-            Assert.Equal(count, outputRegions.Count)
         End Using
     End Sub
 
