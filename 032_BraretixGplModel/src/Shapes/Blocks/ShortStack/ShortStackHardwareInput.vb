@@ -177,11 +177,11 @@ Namespace Shapes.Blocks.ShortStack
 #Region "-- NetworkName --"
         ''' <summary>
         ''' Found by name through the ShouldSerialize/Reset pattern of the property grid, so the
-        ''' value counts as changed whenever it differs from the resource's OutputVariableName. Both
-        ''' methods expect an attached resource.
+        ''' value counts as changed whenever it differs from the resource's OutputVariableName. With
+        ''' no resource it counts as unchanged, so the grid offers no reset.
         ''' </summary>
         Private Function ShouldSerializeNetworkName() As Boolean
-            Return Me.NetworkName <> DirectCast(Me.IndexProperty.Resource, ShortStackHardwareInputResource).OutputVariableName
+            Return Me.IndexProperty.Resource IsNot Nothing AndAlso Me.NetworkName <> DirectCast(Me.IndexProperty.Resource, ShortStackHardwareInputResource).OutputVariableName
         End Function
 
         Private Sub ResetNetworkName()
