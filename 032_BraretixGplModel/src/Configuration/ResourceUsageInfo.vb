@@ -191,11 +191,12 @@ Namespace Configuration
                 For Each r As ResourceRelationship In Me.GetAllRelations
                     ' Ownership cascades. Resources this one owns follow its Active value, as does
                     ' the other side of a mutual ownership where this is the target. The loop runs
-                    ' whether or not the value changed.
+                    ' whether or not the value changed, but a resource that already has the value
+                    ' is not set again, so the two sides of a mutual ownership do not set each other.
                     If r.FromResource Is Me AndAlso r.IsOwnershipRelation Then
-                        r.ToResource.Active = value
+                        If r.ToResource.Active <> value Then r.ToResource.Active = value
                     ElseIf r.ToResource Is Me AndAlso r.Type = MutualOwnership Then
-                        r.FromResource.Active = value
+                        If r.FromResource.Active <> value Then r.FromResource.Active = value
                     End If
                 Next
 
