@@ -152,6 +152,7 @@ Namespace Configuration
         ' No device support platform was used, basically.
         '
         If foundResource Is Nothing Then
+          foundResource = DirectCast(Activator.CreateInstance(resourceType, New Object() {index}), ResourceUsageInfo)
           foundResource.ResourceUsers.Add(New ResourceUserInfo(resourceUser, index))
           Me.Add(foundResource)
         Else
