@@ -132,8 +132,9 @@ Namespace Configuration
     ''' <param name="e">Resource event argument.</param>
     Private Sub OnResourceRemoved(sender As Object, e As ResourceEventArgs) Handles m_ResourceManager.ResourceRemoved
       If e.Context = ResourceEventContext.ResourceCollection Then
-        ' Removal edits the cached list in place without marking it dirty. That list may be the
-        ' one already returned from Resources.
+        ' Removal edits a copy of the cached list without marking it dirty, so a list already
+        ' returned from Resources, and perhaps being enumerated, is left as it is.
+        m_ResolvedResources = New List(Of ResourceUsageInfo)(m_ResolvedResources)
         m_ResolvedResources.Remove(e.Resource)
       End If
     End Sub
