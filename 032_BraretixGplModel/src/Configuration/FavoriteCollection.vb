@@ -23,7 +23,7 @@ Namespace Configuration
         Default Public ReadOnly Property Favorite(resource As AdvancedConfigurableResource) As Favorite
             Get
                 For Each fav In Me
-                    If fav.Resource Is resource Then Return fav
+                    If fav.Resource.Value Is resource Then Return fav
                 Next
 
                 Return Nothing
