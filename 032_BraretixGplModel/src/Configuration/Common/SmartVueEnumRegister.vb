@@ -10,7 +10,7 @@ Namespace Configuration.Common
 
         Private m_DefaultValue As GenericProperty(Of Double) = New GenericProperty(Of Double)(Me, "DefaultValue", 0)
         Private m_Offset As GenericProperty(Of Integer) = New GenericProperty(Of Integer)(Me, "Offset", 0)
-        Private m_EnumerationValue As GenericProperty(Of SmartVueEnumeration) = New GenericProperty(Of SmartVueEnumeration)(Me, "EnumerationValue")
+        Friend m_EnumerationValue As GenericProperty(Of SmartVueEnumeration) = New GenericProperty(Of SmartVueEnumeration)(Me, "EnumerationValue")
         Private m_IconType As System.Type = Nothing
 
         Private m_StartBaseIcon As GenericProperty(Of Integer) = New GenericProperty(Of Integer)(Me, "StartBaseIcon", 0)
@@ -52,8 +52,8 @@ Namespace Configuration.Common
         Public Property EnumerationValue As GenericProperty(Of SmartVueEnumeration)
             Get
                 ' Reading this property can change the register: it links the first enumeration
-                ' when none is set. InternalCompile and WriteXml read the field directly, so they
-                ' never trigger this default.
+                ' when none is set. InternalCompile, WriteXml and the enumeration's list of linked
+                ' registers read the field directly, so they never trigger this default.
                 If Not Me.IsIconRegister AndAlso Me.m_EnumerationValue.Value Is Nothing AndAlso Me.SceneManager IsNot Nothing AndAlso Me.SceneManager.Enumerations.Count > 0 Then
                     Me.m_EnumerationValue.Value = Me.SceneManager.Enumerations(0)
                 End If

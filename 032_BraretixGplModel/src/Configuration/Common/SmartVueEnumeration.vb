@@ -148,7 +148,7 @@ Namespace Configuration.Common
         Public Function GetRegisterNamesLinkedToEnumeration() As List(Of String)
             Dim result As New List(Of String)
             For Each register In Me.m_SceneManager.GetAllRegisters()
-                If TypeOf register Is SmartVueEnumRegister AndAlso register.IsVisibleToUser AndAlso CType(register, SmartVueEnumRegister).EnumerationValue.Value Is Me Then
+                If TypeOf register Is SmartVueEnumRegister AndAlso register.IsVisibleToUser AndAlso CType(register, SmartVueEnumRegister).m_EnumerationValue.Value Is Me Then
                     result.Add(register.Name.Value)
                 End If
             Next
