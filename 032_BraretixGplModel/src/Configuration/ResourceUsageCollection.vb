@@ -335,7 +335,8 @@ Namespace Configuration
 
         ' Only when the last user is gone is the resource deactivated or removed.
         If foundResource.ResourceUsers.Count = 0 Then
-          Dim resourceMode As ResourceMode = m_ResourceManager.Project.DevicePlatform.GetResourceMode(resourceType)
+          ' Without a platform there is no mode, so the entry is removed.
+          Dim resourceMode As ResourceMode = If(m_ResourceManager.Project.DevicePlatform?.GetResourceMode(resourceType), ResourceMode.None)
 
           ' With InactiveAllowed the entry stays in the collection and is only deactivated.
           ' AlwaysActive keeps it active and still listed.
