@@ -6,7 +6,7 @@ Imports Braretix.Gpl.Model.Configuration.Bacnet
 Public Class ResourceManagerTests
 
     <Fact>
-    Public Sub ABlockTakesAnIndexWhenTheProjectHasNoDevicePlatform()
+    Public Sub ABlockTakesAndReleasesAnIndexWhenTheProjectHasNoDevicePlatform()
         Dim project As New Project()
         Dim block As New Shapes.Blocks.InternalConstantNumeric()
 
@@ -15,6 +15,9 @@ Public Class ResourceManagerTests
         Dim resource = Assert.Single(project.ResourceManager.GetResources(Of BacnetAnalogValueResource)())
         Assert.Equal(2, resource.Index)
         Assert.Same(block, Assert.Single(resource.ResourceUsers).User)
+
+        project.ResourceManager.ReleaseResourceIndex(GetType(BacnetAnalogValueResource), 2, block)
+        Assert.Empty(project.ResourceManager.GetResources(Of BacnetAnalogValueResource)(True))
     End Sub
 
     <Fact>
