@@ -266,6 +266,7 @@ Namespace Configuration.ShortStack.ViewModel
       Me.AddViewModelPropertyWithReference(resource.BootDelay, New PropertyWithUnits(Of Single)(Me, "BootDelay"))
       Me.AddViewModelPropertyWithReference(resource.ModuleIdentifier, New GenericProperty(Of Integer)(Me, "ModuleIdentifier"))
       Me.AddViewModelPropertyWithReference(resource.TypeId, New GenericProperty(Of Integer)(Me, "TypeId"))
+      Me.AddProperty(New CustomGenericProperty(Of String)(Me, "ReportableType", AddressOf GetFormattedOutputType))
       ' GetNetworkObjectName casts the common resource to ShortStackNetworkVariableStatusResource,
       ' so the common resource must be of that type.
       Me.AddViewModelPropertyWithReference(CType(CommonResource, ShortStackNetworkVariableStatusResource).NetworkName, New GenericProperty(Of String)(Me, "CommonNetworkName", GetNetworkObjectName()))
