@@ -157,6 +157,7 @@ Namespace Configuration.ShortStack.ViewModel
             AddViewModelPropertyWithReference(model.ProgrammerName, New GenericProperty(Of String)(Me, "ProgrammerName"))
             AddViewModelPropertyWithReference(model.TypeId, New GenericProperty(Of Integer)(Me, "TypeId"))
             AddViewModelPropertyWithReference(model.ModuleIdentifier, New GenericProperty(Of Integer)(Me, "ModuleIdentifier"))
+            AddProperty(New CustomGenericProperty(Of String)(Me, "ReportableType", AddressOf GetFormattedOutputType))
 
             ' The displayed network name comes from the common resource, not from this output.
             AddViewModelPropertyWithReference(CType(Me.CommonResource, ShortStackNetworkVariableStatusResource).NetworkName, New GenericProperty(Of String)(Me, "CommonNetworkName", Me.GetNetworkObjectName()))
