@@ -342,7 +342,7 @@ Browsable(False)>
 
     Public Function GetObjectIdentifier(inputType As SmartVueInputType) As Network.Data.Bacnet.ObjectIdentifier
       Dim instanceId As Integer = Me.GetObjectInstanceId(inputType)
-      Dim objectType As Network.Data.Bacnet.ObjectType = If(inputType = SmartVueInputType.SpaceTemp, Network.Data.Bacnet.ObjectType.BinaryInput, Network.Data.Bacnet.ObjectType.AnalogInput)
+      Dim objectType As Network.Data.Bacnet.ObjectType = If(inputType = SmartVueInputType.Motion, Network.Data.Bacnet.ObjectType.BinaryInput, Network.Data.Bacnet.ObjectType.AnalogInput)
 
       Return New Network.Data.Bacnet.ObjectIdentifier(objectType, instanceId)
     End Function
