@@ -1,8 +1,8 @@
 Namespace Configuration.IP
 ''' <summary>
-''' Reads BacnetIPEmailRecipient components. No property is overridden, so every element goes
-''' through the default ComponentXmlReader handling, including the time and day elements that the
-''' writer formats itself.
+''' Reads BacnetIPEmailRecipient components. The days, times and transitions are read from the
+''' elements and formats the writer gives them; every other element goes through the default
+''' ComponentXmlReader handling.
 ''' </summary>
 Public Class BacnetIPEmailRecipientXmlReader
     Inherits [Shared].Properties.ComponentXmlReader
@@ -31,5 +31,38 @@ Public Class BacnetIPEmailRecipientXmlReader
     Public Overrides Function CanRead(objectType As Type) As Boolean
         Return GetType(BacnetIPEmailRecipient).IsAssignableFrom(objectType)
     End Function
+
+    Protected Overrides Sub ReadPropertyFromXmlNode(prop As [Shared].Properties.ObjectProperty, node As System.Xml.XmlNode)
+        Dim valueNode As System.Xml.XmlNode
+        Select Case True
+            Case prop Is ObjectToRead.DayOfWeek
+                valueNode = node.SelectSingleNode("ValidDays")
+                If valueNode IsNot Nothing Then
+                    ' Monday first and Sunday last, the order GetValuesAsBitString writes them in.
+                    Dim days As BacnetIPDaysOfWeekProperty = ObjectToRead.DayOfWeek.Value
+                    Dim values() As String = valueNode.InnerText.Split(","c)
+                    Dim dayProperties() As [Shared].Properties.ObjectProperty = {days.Monday, days.Tuesday, days.Wednesday, days.Thursday, days.Friday, days.Saturday, days.Sunday}
+                    For i As Integer = 0 To dayProperties.Length - 1
+                        dayProperties(i).FastSetValue(Convert.ToBoolean(values(i)))
+                    Next
+                End If
+
+            Case prop Is ObjectToRead.StartTime, prop Is ObjectToRead.EndTime
+                valueNode = node.SelectSingleNode(If(prop Is ObjectToRead.StartTime, "FromTime", "ToTime"))
+                If valueNode IsNot Nothing Then
+                    ' The seconds the writer appends are dropped, so "08:30:00.00" reads back as "08:30".
+                    prop.FastSetValue(valueNode.InnerText.Substring(0, valueNode.InnerText.LastIndexOf(":"c)))
+                End If
+
+            Case prop Is ObjectToRead.TransitionEnable
+                valueNode = node.SelectSingleNode("Transitions")
+                If valueNode IsNot Nothing Then
+                    ObjectToRead.TransitionEnable.Value.SetValuesFromBitString(valueNode.InnerText)
+                End If
+
+            Case Else
+                MyBase.ReadPropertyFromXmlNode(prop, node)
+        End Select
+    End Sub
 End Class
 End Namespace
