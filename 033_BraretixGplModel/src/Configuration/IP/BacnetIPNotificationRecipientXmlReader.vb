@@ -42,12 +42,50 @@ Namespace Configuration.IP
     End Property
 
     ''' <summary>
-    ''' No property is read specially here; the base component reader reads every property of a
-    ''' notification recipient.
+    ''' The days, times, notification type and transitions are read in ReadPropertyFromXmlNode; the
+    ''' base component reader reads every other property of a notification recipient.
     ''' </summary>
     Public Overrides Function CanRead(ByVal objectType As Type) As Boolean
       Return GetType(BacnetIPNotificationRecipient).IsAssignableFrom(objectType)
     End Function
+
+    ''' <summary>
+    ''' Reads the properties that the writer stores under its own element names and formats.
+    ''' </summary>
+    Protected Overrides Sub ReadPropertyFromXmlNode(ByVal prop As ObjectProperty, ByVal node As System.Xml.XmlNode)
+      Dim valueNode As System.Xml.XmlNode
+      Select Case True
+        Case prop Is Me.ObjectToRead.DayOfWeek
+          valueNode = node.SelectSingleNode("ValidDays")
+          If valueNode IsNot Nothing Then
+            ' Monday first and Sunday last, the order GetValuesAsBitString writes them in.
+            Dim days As BacnetIPDaysOfWeekProperty = Me.ObjectToRead.DayOfWeek.Value
+            Dim values() As String = valueNode.InnerText.Split(","c)
+            Dim dayProperties() As ObjectProperty = {days.Monday, days.Tuesday, days.Wednesday, days.Thursday, days.Friday, days.Saturday, days.Sunday}
+            For i As Integer = 0 To dayProperties.Length - 1
+              dayProperties(i).FastSetValue(Convert.ToBoolean(values(i)))
+            Next
+          End If
+        Case prop Is Me.ObjectToRead.StartTime, prop Is Me.ObjectToRead.EndTime
+          valueNode = node.SelectSingleNode(If(prop Is Me.ObjectToRead.StartTime, "FromTime", "ToTime"))
+          If valueNode IsNot Nothing Then
+            ' The seconds the writer appends are dropped, so "08:00:00.00" reads back as "08:00".
+            prop.FastSetValue(valueNode.InnerText.Substring(0, valueNode.InnerText.LastIndexOf(":"c)))
+          End If
+        Case prop Is Me.ObjectToRead.NotificationType
+          valueNode = node.SelectSingleNode("IssueConfirmedNotifications")
+          If valueNode IsNot Nothing Then
+            prop.FastSetValue(If(Convert.ToBoolean(valueNode.InnerText), BacnetIPNotificationType.Confirmed, BacnetIPNotificationType.Unconfirmed))
+          End If
+        Case prop Is Me.ObjectToRead.TransitionEnable
+          valueNode = node.SelectSingleNode("Transitions")
+          If valueNode IsNot Nothing Then
+            Me.ObjectToRead.TransitionEnable.Value.SetValuesFromBitString(valueNode.InnerText)
+          End If
+        Case Else
+          MyBase.ReadPropertyFromXmlNode(prop, node)
+      End Select
+    End Sub
 
   End Class
 End Namespace
