@@ -94,11 +94,11 @@ Namespace Configuration.IP
             XmlTools.SetAttributeValue("baseUnitId", node, "98")
             XmlTools.SetAttributeValue("unitId", node, "98")
             XmlTools.SetAttributeValue("configUnitId", node, "98")
-            XmlTools.SetAttributeValue("minValue", node, minimumValue)
+            XmlTools.SetAttributeValue("minValue", node, minimumValue.ToString(System.Globalization.CultureInfo.InvariantCulture))
             XmlTools.SetAttributeValue("maxValue", node, maximumValue)
             ' An out-of-range current value falls back to the maximum. For example, 0 or 150
             ' against 0.1..100 becomes "100".
-            XmlTools.SetAttributeValue("value", node, If(currentValue < minimumValue OrElse currentValue > maximumValue, maximumValue.ToString(), currentValue.ToString))
+            XmlTools.SetAttributeValue("value", node, If(currentValue < minimumValue OrElse currentValue > maximumValue, maximumValue.ToString(), currentValue.ToString(System.Globalization.CultureInfo.InvariantCulture)))
             ' The level value is forced whenever the mode is not Percentage.
             XmlTools.SetAttributeValue("forceValue", node, (Resource.PowerOnLevelMode.Value <> LightDimmingLevelMode.SpecificLevel).ToString)
             XmlTools.SetAttributeValue("tag", node, "Configuration")
@@ -125,9 +125,9 @@ Namespace Configuration.IP
             XmlTools.SetAttributeValue("baseUnitId", node, "98")
             XmlTools.SetAttributeValue("unitId", node, "98")
             XmlTools.SetAttributeValue("configUnitId", node, "98")
-            XmlTools.SetAttributeValue("minValue", node, minimumValue)
+            XmlTools.SetAttributeValue("minValue", node, minimumValue.ToString(System.Globalization.CultureInfo.InvariantCulture))
             XmlTools.SetAttributeValue("maxValue", node, maximumValue)
-            XmlTools.SetAttributeValue("value", node, If(currentValue < minimumValue OrElse currentValue > maximumValue, maximumValue.ToString(), currentValue.ToString))
+            XmlTools.SetAttributeValue("value", node, If(currentValue < minimumValue OrElse currentValue > maximumValue, maximumValue.ToString(), currentValue.ToString(System.Globalization.CultureInfo.InvariantCulture)))
             XmlTools.SetAttributeValue("forceValue", node, (Resource.SystemFailLevelMode.Value <> LightDimmingLevelMode.SpecificLevel).ToString)
             XmlTools.SetAttributeValue("tag", node, "Configuration")
             Return New LightAndSunblindPropertyInfo(node)
