@@ -91,4 +91,32 @@ Public Class IPModelTests
         Assert.Equal("Lights", doc.SelectSingleNode("//Favorites/Group/Name").InnerText)
     End Sub
 
+    <Fact>
+    Public Sub NotificationClassReadsItsRecipientsDaysTimesAndTransitionsBack()
+        Dim saved As New BacnetIPNotificationClassResource(0)
+        Dim email As New BacnetIPEmailRecipient("Service")
+        Dim destination As New BacnetIPNotificationRecipient("Desk")
+        For Each recipient As Object In {email, destination}
+            recipient.DayOfWeek.Value.Sunday.Value = False
+            recipient.StartTime.Value = "8:30"
+            recipient.EndTime.Value = "17:45"
+            recipient.TransitionEnable.Value.ToFault.Value = False
+        Next
+        destination.NotificationType.Value = BacnetIPNotificationType.Confirmed
+        saved.EmailRecipients.Value.Add(email)
+        saved.Recipients.Value.Add(destination)
+        Dim doc As New XmlDocument()
+        doc.AppendChild(doc.CreateElement("Config"))
+        Dim node = Braretix.Shared.Properties.ObjectXmlHelper.WriteToXmlNode(saved, doc.DocumentElement)
+
+        Dim read As New BacnetIPNotificationClassResource(0)
+        Braretix.Shared.Properties.ObjectXmlHelper.ReadFromXmlNode(read, node)
+        For Each recipient As Object In {read.EmailRecipients.Value.Single(), read.Recipients.Value.Single()}
+            Assert.Equal({False, True}, {CBool(recipient.DayOfWeek.Value.Sunday.Value), CBool(recipient.DayOfWeek.Value.Monday.Value)})
+            Assert.Equal({"8:30", "17:45"}, {CStr(recipient.StartTime.Value), CStr(recipient.EndTime.Value)})
+            Assert.Equal({True, False, True}, {CBool(recipient.TransitionEnable.Value.ToOffNormal.Value), CBool(recipient.TransitionEnable.Value.ToFault.Value), CBool(recipient.TransitionEnable.Value.ToNormal.Value)})
+        Next
+        Assert.Equal(BacnetIPNotificationType.Confirmed, read.Recipients.Value.Single().NotificationType.Value)
+    End Sub
+
 End Class
