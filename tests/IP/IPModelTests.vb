@@ -119,4 +119,17 @@ Public Class IPModelTests
         Assert.Equal(BacnetIPNotificationType.Confirmed, read.Recipients.Value.Single().NotificationType.Value)
     End Sub
 
+    <Fact>
+    Public Sub ComSensorGivesItsTemperatureAndMotionObjectsTheirOwnIdentifiers()
+        Dim project As New Braretix.Gpl.Model.Project()
+        project.SetDevicePlatform(New Braretix.Gpl.Model.Platforms.IP.IPPlatform(New Braretix.Network.Data.DynamicDevice(), Nothing))
+        Dim comSensor = CType(project.ResourceManager.CreateNextResource(GetType(IPSmartVueModuleResource)), IPSmartVueModuleResource)
+        comSensor.ModelType.Value = SmartVueModelType.ECSmartVueM
+
+        For Each inputType In {SmartVueInputType.SpaceTemp, SmartVueInputType.Motion}
+            Dim identifier = comSensor.GetInputResource(inputType, False).GetObjectIdentifier()
+            Assert.Equal({CInt(identifier.ObjectType), identifier.InstanceId}, {CInt(comSensor.GetObjectIdentifier(inputType).ObjectType), comSensor.GetObjectIdentifier(inputType).InstanceId})
+        Next
+    End Sub
+
 End Class
