@@ -111,9 +111,9 @@ Namespace Commands
 		''' <param name="command">The <see cref="Command"/> object.</param>
 		''' <seealso cref="CommandHistory.Clear"/>
 		Public Sub Add(ByVal command As Command)
-			' While CanRedo is True, the command is not recorded and CommandExecuted is not
-			' raised.
-			If Not Me.CanRedo() Then
+			' Before any undo (no current command) the command is always recorded. After an undo,
+			' while CanRedo is True, the command is not recorded and CommandExecuted is not raised.
+			If (Me.CurrentCommand Is Nothing) OrElse Not Me.CanRedo() Then
 				Me.m_CommandStack.Add(command)
 				RaiseEvent CommandExecuted(Me, EventArgs.Empty)
 			End If
