@@ -214,7 +214,7 @@ Namespace Shapes.Blocks
             Dim name As String
 
             'Check if we create an exported port.
-            If TypeOf fromPort Is ExportedPort AndAlso Object.ReferenceEquals(fromPort.Block, Me) Then
+            If TypeOf fromPort Is ExportedPort AndAlso (Object.ReferenceEquals(fromPort.Block.InputPorts, Me) OrElse Object.ReferenceEquals(fromPort.Block.OutputPorts, Me)) Then
                 name = fromPort.Name
             Else
                 'Otherwise, it is a simple block.
