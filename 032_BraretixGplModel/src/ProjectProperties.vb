@@ -501,8 +501,8 @@ Public Class ProjectProperties
    ''' <summary>
    ''' Name and Description come from the project argument, not from this object's fields. The
    ''' last-modification values are the current user, time and machine, and unlike GetObjectData
-   ''' they are not stored back. Identifier and custom properties are not written, so reading
-   ''' this XML back through FromXml yields a new identifier.
+   ''' they are not stored back. Custom properties are not written; the Identifier is, so
+   ''' reading this XML back through FromXml keeps it.
    ''' </summary>
    Public Function ToXml(ByVal project As Project) As String
       Dim sb As New StringBuilder
@@ -537,6 +537,8 @@ Public Class ProjectProperties
 
          doc.WriteElementString("ApplicationVersion", _
             GetEntryAssembly.GetName.Version.ToString)
+
+         doc.WriteElementString("Identifier", Me.m_Identifier)
 
          doc.WriteEndElement()
          doc.WriteEndDocument()
