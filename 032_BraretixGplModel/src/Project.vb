@@ -443,7 +443,7 @@ Public Class Project
 
         NotifyProjectChanged()
 
-        If TypeOf DevicePlatform Is ISupportsMeasurementSystem Then
+        If DevicePlatform IsNot Nothing AndAlso TypeOf DevicePlatform.Device Is ISupportsMeasurementSystem Then
           CType(DevicePlatform.Device, ISupportsMeasurementSystem).ChangeMeasurementSystem(value)
         End If
 
