@@ -9,7 +9,8 @@ Imports Braretix.Plugin
 ''' <summary>
 ''' GFX (038) in-process under Xvfb: the server connection dialog opened twice in one run (019), a text document
 ''' added and typed in, a password-protected project saved to a file and opened again, and the project converter
-''' with the shipped and a custom rule file (032); the project information saved with a project.
+''' with the shipped and a custom rule file (032); the project information saved with a project, and a measurement
+''' system changed on a LON controller.
 ''' </summary>
 Public Class GfxProjectFileTests
 
@@ -134,6 +135,21 @@ Public Class GfxProjectFileTests
             ' As the IP controller's conflict check reads the project found on the device.
             Assert.Equal(project.Identifier, ProjectProperties.FromXml(info.OuterXml).Identifier)
         End Using
+    End Sub
+
+    <Fact>
+    Public Sub AMeasurementSystemChangedInTheProjectReachesTheControllersNetworkVariables()
+        GfxLonBuildTests.WithGfxOn("Controller2", Nothing,
+            Sub(app, main, dialogs)
+                Dim device = CType(app.DevicePlatform.Device, Network.Data.Lon.LonDevice)
+                Dim variable = device.LonMarkObjects.Cast(Of Network.Data.Lon.LonMarkObject)().SelectMany(Function(o) o.NetworkVariables).Single(Function(v) v.Name = "nvoTemp")
+
+                app.ProjectManager.Project.MeasurementSystem = Network.Data.MeasurementSystem.US ' Project properties > Measurement System
+
+                ' The variable shows its type's default format for US (the stand-in's format file has SI ones only, so that one).
+                Assert.Equal(CType(variable.Format.FormatConverter.GetDefaultUSConversion(), Network.Data.Lon.Drf.RootFormatConversionInfo).FormatName, variable.Format.FullFormatName)
+                Assert.Empty(dialogs)
+            End Sub)
     End Sub
 
     Private Shared Function Start(main As Forms.Main) As GplApplication
