@@ -38,13 +38,7 @@ Public Class BacnetIPEmailRecipientXmlReader
             Case prop Is ObjectToRead.DayOfWeek
                 valueNode = node.SelectSingleNode("ValidDays")
                 If valueNode IsNot Nothing Then
-                    ' Monday first and Sunday last, the order GetValuesAsBitString writes them in.
-                    Dim days As BacnetIPDaysOfWeekProperty = ObjectToRead.DayOfWeek.Value
-                    Dim values() As String = valueNode.InnerText.Split(","c)
-                    Dim dayProperties() As [Shared].Properties.ObjectProperty = {days.Monday, days.Tuesday, days.Wednesday, days.Thursday, days.Friday, days.Saturday, days.Sunday}
-                    For i As Integer = 0 To dayProperties.Length - 1
-                        dayProperties(i).FastSetValue(Convert.ToBoolean(values(i)))
-                    Next
+                    ObjectToRead.DayOfWeek.Value.SetValuesFromBitString(valueNode.InnerText)
                 End If
 
             Case prop Is ObjectToRead.StartTime, prop Is ObjectToRead.EndTime

@@ -317,5 +317,20 @@ Namespace Configuration.IP
             ' order.
             Return String.Empty + Me.Monday.Value.ToString() & "," & Me.Tuesday.Value.ToString() & "," & Me.Wednesday.Value.ToString() & "," & Me.Thursday.Value.ToString() & "," & Me.Friday.Value.ToString() & "," & Me.Saturday.Value.ToString() & "," & Me.Sunday.Value.ToString()
         End Function
+
+        Public Sub SetValuesFromBitString(value As String)
+            ' Reads the string GetValuesAsBitString writes, Monday first and Sunday last.
+            Dim values() As String = value.Split(New [Char]() {","c}, StringSplitOptions.RemoveEmptyEntries)
+            If values.Length = 7 Then
+                Me.Monday.FastSetValue(Convert.ToBoolean(values(0)))
+                Me.Tuesday.FastSetValue(Convert.ToBoolean(values(1)))
+                Me.Wednesday.FastSetValue(Convert.ToBoolean(values(2)))
+                Me.Thursday.FastSetValue(Convert.ToBoolean(values(3)))
+                Me.Friday.FastSetValue(Convert.ToBoolean(values(4)))
+                Me.Saturday.FastSetValue(Convert.ToBoolean(values(5)))
+                Me.Sunday.FastSetValue(Convert.ToBoolean(values(6)))
+                Save()
+            End If
+        End Sub
     End Class
 End Namespace

@@ -58,13 +58,7 @@ Namespace Configuration.IP
         Case prop Is Me.ObjectToRead.DayOfWeek
           valueNode = node.SelectSingleNode("ValidDays")
           If valueNode IsNot Nothing Then
-            ' Monday first and Sunday last, the order GetValuesAsBitString writes them in.
-            Dim days As BacnetIPDaysOfWeekProperty = Me.ObjectToRead.DayOfWeek.Value
-            Dim values() As String = valueNode.InnerText.Split(","c)
-            Dim dayProperties() As ObjectProperty = {days.Monday, days.Tuesday, days.Wednesday, days.Thursday, days.Friday, days.Saturday, days.Sunday}
-            For i As Integer = 0 To dayProperties.Length - 1
-              dayProperties(i).FastSetValue(Convert.ToBoolean(values(i)))
-            Next
+            Me.ObjectToRead.DayOfWeek.Value.SetValuesFromBitString(valueNode.InnerText)
           End If
         Case prop Is Me.ObjectToRead.StartTime, prop Is Me.ObjectToRead.EndTime
           valueNode = node.SelectSingleNode(If(prop Is Me.ObjectToRead.StartTime, "FromTime", "ToTime"))
