@@ -81,7 +81,7 @@ Namespace Configuration.IP2.Synchronization
 
                 ' For the local device with object type 8, the stored instance is replaced by
                 ' &H3FFFFF.
-                If ObjectToWrite.UseLocalDevice.Value AndAlso ObjectToWrite.ObjectType.Value = Global.Braretix.Network.Data.Bacnet.ObjectType.Device Then objectIdentifier = &H3FFFFF
+                If ObjectToWrite.UseLocalDevice.Value AndAlso ObjectToWrite.ObjectType.Value = Network.Data.Bacnet.ObjectType.Device Then objectIdentifier = &H3FFFFF
 
                 ' Both halves of the identifier are written here, so the ObjectInstance branch
                 ' below writes nothing.
