@@ -78,6 +78,21 @@ Public Class GfxCustomBlockTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub AnExportedInputOfACustomBlockExportedAsAnOutputKeepsItsName()
+        Using main As New Forms.Main()
+            main.Show()
+            Application.DoEvents()
+            Dim add As Add = Nothing, multiply As Multiply = Nothing
+            Dim controller = OpenCustomBlockOfAddAndMultiply(main, add, multiply)
+            Dim input = controller.CreateExportedInput(CType(add.InputPorts(0), IInputPort))
+
+            Dim output = controller.CreateExportedOutput(CType(input, IOutputPort)) ' Link To > Exported Output on the exported input
+
+            Assert.Equal(input.Name, output.Name)
+        End Using
+    End Sub
+
     ''' <summary>Encapsulates Add → Multiply of a new project's sheet in a custom block and opens it, as View Content... does.</summary>
     Friend Shared Function OpenCustomBlockOfAddAndMultiply(main As Forms.Main, ByRef add As Add, ByRef multiply As Multiply) As Documents.DrawingDocumentController
         Dim app = CType(GetType(Forms.Main).GetField("m_MainUI", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(main), GplApplication)

@@ -85,19 +85,4 @@ Public Class SheetEditingTests
         End Using
     End Sub
 
-    <Fact>
-    Public Sub AnExportedInputOfACustomBlockExportedAsAnOutputKeepsItsName()
-        Using main As New Braretix.Gpl.UI.Forms.Main()
-            main.Show()
-            Application.DoEvents()
-            Dim add As Add = Nothing, multiply As Multiply = Nothing
-            Dim controller = GfxCustomBlockTests.OpenCustomBlockOfAddAndMultiply(main, add, multiply)
-            Dim input = controller.CreateExportedInput(CType(add.InputPorts(0), IInputPort))
-
-            Dim output = controller.CreateExportedOutput(CType(input, IOutputPort)) ' Link To > Exported Output on the exported input
-
-            Assert.Equal(input.Name, output.Name)
-        End Using
-    End Sub
-
 End Class
