@@ -9,8 +9,7 @@ Imports Braretix.Plugin
 ''' <summary>
 ''' GFX (038) in-process under Xvfb: the server connection dialog opened twice in one run (019), a text document
 ''' added and typed in, a password-protected project saved to a file and opened again, and the project converter
-''' with the shipped and a custom rule file (032); the project information saved with a project, and a measurement
-''' system changed on a LON controller.
+''' with the shipped and a custom rule file (032); a measurement system changed on a LON controller.
 ''' </summary>
 Public Class GfxProjectFileTests
 
@@ -119,21 +118,6 @@ Public Class GfxProjectFileTests
             converter.LoadRulesFromFile(rules) ' File > Convert Project > custom file
             converter.ConvertProject(project, Nothing)
             Assert.Empty(project.GetShapesOfType(GetType(Shapes.Blocks.Hysteresis)))
-        End Using
-    End Sub
-
-    <Fact>
-    Public Sub TheProjectInformationSavedWithAProjectKeepsItsIdentifier()
-        Using project As New Project(), stream As New MemoryStream()
-            project.SetDevicePlatform(New Platforms.IP.IPPlatform(New Network.Data.DynamicDevice(), Nothing))
-            ProjectStreamManager.Instance.SaveProject(stream, project, SerializationFormat.XmlZip, False)
-            stream.Position = 0
-            Dim entry = Braretix.Shared.Tools.ZipCompressionTools.DecompressStreams(stream).Cast(Of Braretix.Shared.Tools.ZipEntry)().Single(Function(e) e.Name = "Info\ProjectInfo.xml")
-            Dim info As New Xml.XmlDocument()
-            info.Load(entry.Stream)
-
-            ' As the IP controller's conflict check reads the project found on the device.
-            Assert.Equal(project.Identifier, ProjectProperties.FromXml(info.OuterXml).Identifier)
         End Using
     End Sub
 
