@@ -22,10 +22,7 @@ Public Class GfxWindowsTests
     <Fact>
     Public Sub ThePropertiesPaneShowsAndEditsTheSelectedBlock()
         Using main As New Forms.Main()
-            main.Show()
-            Application.DoEvents()
-            Dim app = CType(GetType(Forms.Main).GetField("m_MainUI", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(main), GplApplication)
-            app.CreateNewProject(False)
+            Dim app = ProjectPrintTests.StartWithNewProject(main)
             Dim block As New Shapes.Blocks.Hysteresis()
             CType(app.ProjectManager.Project.Documents(0), DrawingDocument).Shapes.Add(block)
             app.ProjectManager.ActivateDocument(app.ProjectManager.Project.Documents(0))
