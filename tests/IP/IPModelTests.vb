@@ -2,7 +2,7 @@ Imports System.Xml
 Imports Braretix.Gpl.Model.Configuration.Common
 Imports Braretix.Gpl.Model.Configuration.IP
 
-''' <summary>The IP family's model (033): generic extension byte order, the SmartVue scene file, light and multi-sensor objects and the LCD screen's favorites.</summary>
+''' <summary>The IP family's model (033): generic extension byte order, the SmartVue scene file, light and multi-sensor objects, the LCD screen's favorites, the notification class's recipients read back and the ComSensor's object identifiers.</summary>
 Public Class IPModelTests
 
     Private Shared Function Extension(registers As String) As GenericExtensionInfo
