@@ -437,8 +437,9 @@ Namespace Platforms.IP
         End Function
 
         ''' <summary>
-        ''' Builds a schedule line. It looks up the state text among calendar shapes by the
-        ''' schedule's own Index, the same way the calendar line does.
+        ''' Builds a schedule line. The state text comes from the "CurrentState" output format of
+        ''' the schedule shape with the same Index. It stays empty when no such shape exists or
+        ''' its format is unsupported.
         ''' </summary>
         Private Function GetIPScheduleEDE(ByVal resourceObject As BacnetIPScheduleResource) As String
 
@@ -450,12 +451,12 @@ Namespace Platforms.IP
             Dim StateText As Object = ""
 
 
-            Dim objCalendarList = Project.GetShapesOfType(GetType(BacnetIPCalendar))
-            Dim myobjCalendar = (From cal As BacnetIPCalendar In objCalendarList
-                                 Where cal.Index = resourceObject.Index).DefaultIfEmpty(Nothing).FirstOrDefault
+            Dim objScheduleList = Project.GetShapesOfType(GetType(BacnetIPSchedule))
+            Dim myobjSchedule = (From sch As BacnetIPSchedule In objScheduleList
+                                 Where sch.Index = resourceObject.Index).DefaultIfEmpty(Nothing).FirstOrDefault
 
-            If Not IsNothing(myobjCalendar) Then
-                StateText = StateTexts.Add(myobjCalendar.OutputPorts("CurrentState").Format)
+            If Not IsNothing(myobjSchedule) AndAlso StateTexts.IsSupportedFormat(myobjSchedule.OutputPorts("CurrentState").Format) Then
+                StateText = StateTexts.Add(myobjSchedule.OutputPorts("CurrentState").Format)
             End If
 
             Return FormatLineEDE(uniqueKey, DeviceInstance, SignalTypeText, oject_Type, instance, description, "", "", "", If(resourceObject.HasPriorityTable, "Y", "N"), "Y", "", "", StateText, "")
