@@ -2,7 +2,7 @@ Imports System.Xml
 Imports Braretix.Gpl.Model.Configuration.Common
 Imports Braretix.Gpl.Model.Configuration.IP
 
-''' <summary>The IP family's model (033): generic extension byte order, the SmartVue scene file, light and multi-sensor objects, the LCD screen's favorites, the notification class's recipients read back and the ComSensor's object identifiers.</summary>
+''' <summary>The IP family's model (033): generic extension byte order, the SmartVue scene file, light and multi-sensor objects, the LCD screen's favorites, the notification class's recipients read back, the ComSensor's object identifiers and the EDE export's schedule rows.</summary>
 Public Class IPModelTests
 
     Private Shared Function Extension(registers As String) As GenericExtensionInfo
@@ -130,6 +130,28 @@ Public Class IPModelTests
             Dim identifier = comSensor.GetInputResource(inputType, False).GetObjectIdentifier()
             Assert.Equal({CInt(identifier.ObjectType), identifier.InstanceId}, {CInt(comSensor.GetObjectIdentifier(inputType).ObjectType), comSensor.GetObjectIdentifier(inputType).InstanceId})
         Next
+    End Sub
+
+    <Fact>
+    Public Sub EdeExportGivesAScheduleTheStateTextsOfItsOwnBlock()
+        Dim project As New Braretix.Gpl.Model.Project()
+        project.SetDevicePlatform(New Braretix.Gpl.Model.Platforms.IP.IPPlatform(New Braretix.Network.Data.DynamicDevice(), Nothing))
+        Dim sheet As New Braretix.Gpl.Model.DrawingDocument("Main")
+        project.Documents.Add(sheet)
+        Dim schedule As New Braretix.Gpl.Model.Shapes.Blocks.IP.BacnetIPSchedule()
+        sheet.Shapes.Add(New Braretix.Gpl.Model.Shapes.Blocks.IP.BacnetIPCalendar()) ' of the same index as the schedule
+        sheet.Shapes.Add(schedule)
+        schedule.CurrentStateOutput.Format = New Braretix.Gpl.Model.Shapes.Blocks.BooleanFormat("Occupied", "Unoccupied")
+
+        Using folder As New TempFolder()
+            Dim export As New Braretix.Gpl.Model.Platforms.IP.EdeExport(project, Path.Combine(folder.Path, "Plant_ede.csv")) With {.ControllerName = "Plant", .ProjectName = "Plant"}
+            ' The rows, as Export has them written to the EDE file.
+            GetType(Braretix.Gpl.Model.Platforms.IP.EdeExport).GetMethod("WriteEdeData", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(export, {New Text.StringBuilder()})
+
+            ' The columns: object-type is the 4th, state-text-reference the 14th.
+            Dim scheduleRow = File.ReadAllLines(export.EdeFilePath).Select(Function(l) l.Split({export.ListSeperator}, StringSplitOptions.None)).Single(Function(c) c.Length > 13 AndAlso c(3) = "17")
+            Assert.Equal({"Occupied", "Unoccupied"}, export.StateTexts(CInt(scheduleRow(13))))
+        End Using
     End Sub
 
 End Class
