@@ -436,11 +436,11 @@ Namespace Platforms.Bacnet
             Dim objectDeviceInstance As Integer = resourceObject.GetObjectIdentifier().InstanceId
             Dim rsName As String = If(String.IsNullOrEmpty(resourceObject.Description), String.Empty, resourceObject.Description)
             Dim stateText As Object = ""
-            ' State texts are taken from the BacnetCalendar shape whose Index matches this
-            ' schedule.
-            Dim cal As BacnetCalendar = Project.GetShapesOfType(GetType(BacnetCalendar)).Select(Function(shape) CType(shape, BacnetCalendar)).Where(Function(calShape) calShape.Index = resourceObject.Index).DefaultIfEmpty(Nothing).FirstOrDefault()
-            If Not IsNothing(cal) Then
-                stateText = StateTexts.Add(cal.OutputPorts("CurrentState").Format)
+            ' State texts are taken from the BacnetSchedule shape whose Index matches this
+            ' schedule, when its format is supported.
+            Dim sch As BacnetSchedule = Project.GetShapesOfType(GetType(BacnetSchedule)).Select(Function(shape) CType(shape, BacnetSchedule)).Where(Function(schShape) schShape.Index = resourceObject.Index).DefaultIfEmpty(Nothing).FirstOrDefault()
+            If Not IsNothing(sch) AndAlso StateTexts.IsSupportedFormat(sch.OutputPorts("CurrentState").Format) Then
+                stateText = StateTexts.Add(sch.OutputPorts("CurrentState").Format)
             End If
             Return FormatLineEDE(name, DeviceInstance, description, objectType, objectDeviceInstance, rsName, "", "", "", If(resourceObject.HasPriorityTable(), "Y", "N"), "N", "", "", stateText, "")
         End Function
