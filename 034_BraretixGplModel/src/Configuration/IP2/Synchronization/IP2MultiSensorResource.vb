@@ -294,7 +294,7 @@ Namespace Configuration.IP2.Synchronization
                 Dim nodeProp = TryCast(node.SelectToken($"{AttributeResolver.GetJsonPropertyPath(prop)}.{AttributeResolver.GetJsonPropertyName(prop)}")?.Parent, JProperty)
                 If nodeProp IsNot Nothing Then
                     ' Matching ignores case. Both "CovConfirmed" and "Cov" give Cov, and
-                    ' ConfirmedCov is not touched here. Any other text assigns nothing and saves
+                    ' ConfirmedCov tells them apart. Any other text assigns nothing and saves
                     ' nothing.
                     Select Case True
                         Case String.Equals("Poll", CStr(nodeProp.Value), StringComparison.OrdinalIgnoreCase)
@@ -304,6 +304,8 @@ Namespace Configuration.IP2.Synchronization
                              String.Equals("Cov", CStr(nodeProp.Value), StringComparison.OrdinalIgnoreCase)
                             ObjectToRead.ReadMethod.Value = BacnetIPNetworkValueReadMethod.SubscribeCOV
                             ObjectToRead.ReadMethod.Save()
+                            ObjectToRead.ConfirmedCov.Value = String.Equals("CovConfirmed", CStr(nodeProp.Value), StringComparison.OrdinalIgnoreCase)
+                            ObjectToRead.ConfirmedCov.Save()
                         Case String.Equals("ReceiveBroadcast", CStr(nodeProp.Value), StringComparison.OrdinalIgnoreCase)
                             ObjectToRead.ReadMethod.Value = BacnetIPNetworkValueReadMethod.ReceiveBroadcast
                             ObjectToRead.ReadMethod.Save()
