@@ -104,7 +104,7 @@ Namespace Configuration.IP
             End Get
         End Property
 
-        <XmlVisible(False), DefaultValue(SmartVueDateTimeFormat.DateHoursMinutes)>
+        <XmlVisible(False), DefaultValue(5)>
         Public ReadOnly Property DefaultSceneTimeout As GenericProperty(Of Integer)
             Get
                 Return CType(Properties("DefaultSceneTimeout"), GenericProperty(Of Integer))
