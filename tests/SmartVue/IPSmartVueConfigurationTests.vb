@@ -10,7 +10,7 @@ Imports Braretix.Gpl.UI.UIPlatforms.IP
 Imports Braretix.Network.Data
 Imports Infragistics.Win.UltraWinTree
 
-''' <summary>039's SmartVue configuration form, opened through a SmartVue module's "Configure Scenes..." action.</summary>
+''' <summary>039's SmartVue configuration form, opened through a SmartVue module's "Configure Scenes..." action: its scenes, limits and filter, and a scene added there.</summary>
 Public Class IPSmartVueConfigurationTests
 
     <Fact>
@@ -67,6 +67,51 @@ Public Class IPSmartVueConfigurationTests
             Assert.False(scene.EnableLowLimit.Value)
             Assert.True(limitsFollowScene)
             Assert.True(filterFollowsScene)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ASceneAddedTakesTheDefaultSceneTimeoutOfANewProject()
+        Using main As New Forms.Main()
+            main.Show()
+            Application.DoEvents()
+            Dim app = CType(GetType(Forms.Main).GetField("m_MainUI", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(main), GplApplication)
+            app.CreateNewProject(False)
+            Dim platform As New IPPlatform(New DynamicDevice(), Nothing)
+            GetType(GplApplication).GetField("m_DevicePlatform", BindingFlags.Instance Or BindingFlags.NonPublic).SetValue(app, platform)
+            app.ProjectManager.Project.SetDevicePlatform(platform)
+            Dim resource = CType(app.ProjectManager.Project.ResourceManager.CreateNextResource(GetType(IPSmartVueModuleResource)), IPSmartVueModuleResource)
+            Dim manager = FormatterServices.GetUninitializedObject(GetType(IPResourceConfigurationManager))
+            GetType(DisplayableResourceManager).GetField("m_Application", BindingFlags.Instance Or BindingFlags.NonPublic).SetValue(manager, app)
+            Dim node As New DisplayableResource(Nothing, resource)
+            GetType(IPResourceConfigurationManager).GetMethod("SetupSmartVueModuleObject", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(manager, {node})
+
+            Dim added As SmartVueScene = Nothing
+            Dim timer As New Timer With {.Interval = 100}
+            AddHandler timer.Tick,
+                Sub()
+                    timer.Stop()
+                    Try
+                        Dim configurator = CType(Application.OpenForms.OfType(Of IPSmartVueConfiguration)().Single().Controls.Find("SmartVueSceneConfigurator1", True).Single(), IPSmartVueSceneConfigurator)
+                        ' The main rolling scenes selected, then the toolbar's Normal Display.
+                        Dim parentNode = CType(configurator.Controls.Find("utwMenu", True).Single(), UltraTree).Nodes("Scenes").Nodes.Cast(Of UltraTreeNode)().First(Function(n) CType(n.Tag, SmartVueScene).Section = SmartVueSceneSection.MainRollingScenes)
+                        parentNode.Selected = True
+                        Dim tool = CType(GetType(IPSmartVueSceneConfigurator).GetProperty("utmMain", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(configurator), Infragistics.Win.UltraWinToolbars.UltraToolbarsManager).Tools("NormalDisplay")
+                        tool.GetType().GetMethod("OnToolClick", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(tool, Nothing)
+                        added = CType(parentNode.Tag, SmartVueScene).ChildrenScenes.Last()
+                    Finally
+                        For Each form In Application.OpenForms.Cast(Of Form)().Where(Function(f) f IsNot main).ToList()
+                            form.Close()
+                        Next
+                    End Try
+                End Sub
+            timer.Start()
+            node.Actions.Single(Function(a) a.Key = "ConfigureSmartVueScenes").InvokeAction(node)
+            timer.Dispose()
+
+            ' Five seconds, as every new scene starts.
+            Assert.Equal(SmartVueSceneFunction.NormalDisplay, added.SceneFunction.Value)
+            Assert.Equal(5, added.Timeout.Value)
         End Using
     End Sub
 
