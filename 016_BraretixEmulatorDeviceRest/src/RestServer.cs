@@ -50,6 +50,15 @@ namespace Braretix.Emulator.Device.Rest
             });
         }
 
+        public void Stop()
+        {
+            if (m_WebApp != null)
+            {
+                m_WebApp.Dispose();
+                m_WebApp = null;
+            }
+        }
+
         private Options SetupServerParameters(string[] args)
         {
             string fullArgsLine = string.Join(" ", args);
