@@ -8,6 +8,8 @@ namespace Braretix.Emulator.Device.Rest
     /// </summary>
     public class RestService : EmulatorService
     {
+        private RestServer m_Server;
+
         #region Construction and Initialization
 
         /// <summary>
@@ -27,8 +29,17 @@ namespace Braretix.Emulator.Device.Rest
         /// </summary>
         protected override void InternalStart()
         {
-            var server = new RestServer();
-            server.Run();
+            m_Server = new RestServer();
+            m_Server.Run();
+        }
+
+        /// <summary>
+        /// Stop the service
+        /// </summary>
+        protected override void InternalStop()
+        {
+            m_Server.Stop();
+            m_Server = null;
         }
 
         #endregion
