@@ -12,11 +12,12 @@ Namespace Model.Data.Bacnet
         End Sub
 
         ''' <summary>
-        ''' Only the period is taken from the network event; the priority stays 16.
+        ''' The period and the priority are taken from the network event.
         ''' </summary>
         Public Sub New(ByVal owner As BacnetSchedule, ByVal value As Network.Data.Bacnet.SpecialEvent)
             Me.New(owner)
             Period = New BacnetSpecialEventPeriod(value.Period)
+            EventPriority = value.EventPriority
         End Sub
 
         Public Sub New(ByVal owner As BacnetSchedule, ByVal value() As Byte, ByVal offset As Integer)
