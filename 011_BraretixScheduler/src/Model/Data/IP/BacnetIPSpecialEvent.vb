@@ -32,6 +32,7 @@ Public Class BacnetIPSpecialEvent
     Public Sub New(owner As BacnetIPSchedule, value As Braretix.Network.Data.Bacnet.SpecialEvent)
         Me.New(owner)
         Me.Period = New BacnetIPSpecialEventPeriod(value.Period)
+        EventPriority = value.EventPriority
 
         ReadBacnetObject(owner, value)
     End Sub
