@@ -16,8 +16,9 @@ Namespace Model.Data.Lon
 
         Public Sub New(ByVal owner As LonSchedule, ByVal value As Network.Data.Bacnet.SpecialEvent)
             Me.New(owner)
-            ' Only the period is taken from value, so priority stays 16.
+            ' The period and the priority are taken from value.
             Period = New LonSpecialEventPeriod(value.Period)
+            EventPriority = value.EventPriority
         End Sub
 
         Public Sub New(ByVal owner As LonSchedule, ByVal value As Byte(), ByVal offset As Integer)
