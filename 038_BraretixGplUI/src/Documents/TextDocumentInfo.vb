@@ -40,6 +40,9 @@ Namespace Documents
 		End Sub
 
 		Public Overrides Sub CloseView()
+			If (m_View Is Nothing) Then
+				Return
+			End If
 			m_View.Close()
 		End Sub
 
