@@ -339,9 +339,12 @@ Public Class FindSymbol
             '
             m_CancellationToken.Cancel()
 
-            ' And wait for the cancellation to be successful ...
+            ' And wait for the cancellation to be successful ... The search hands its events to this
+            ' thread, so messages are processed while it ends.
             '
-            m_CancellationToken.Token.WaitHandle.WaitOne()
+            Do While m_CurrentSearch.Running
+                System.Windows.Forms.Application.DoEvents()
+            Loop
         End If
 
         ResetSearch()
