@@ -59,4 +59,30 @@ Public Class GfxWindowsTests
             End Using
         End Using
     End Sub
+
+    <Fact>
+    Public Sub ANewProjectWaitsForTheRunningSearchOfTheOldOneToEnd()
+        Using main As New Forms.Main()
+            Dim app = ProjectPrintTests.StartWithNewProject(main)
+            Dim sheet = CType(app.ProjectManager.Project.Documents(0), DrawingDocument)
+            For i = 1 To 200
+                sheet.Shapes.Add(New Shapes.Blocks.Hysteresis())
+            Next
+            app.FindSymbol() ' Home › Find
+            Dim window = app.SearchWindow
+            window.Controls.Find("cboSearchText", True).Single().Text = "Hysteresis"
+            CType(window.Controls.Find("btnFindAll", True).Single(), Button).PerformClick()
+            ' The search runs on a thread of its own and hands each of its events to this thread, which takes none until the project changes.
+            Dim search = CType(GetType(Forms.FindSymbol).GetProperty("m_CurrentSearch", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(window), Utils.SearchManager)
+            Dim until = DateTime.Now.AddSeconds(30)
+            While Not search.Running AndAlso DateTime.Now < until
+                Threading.Thread.Sleep(20)
+            End While
+            Assert.True(search.Running)
+
+            app.CreateNewProject(False)
+
+            Assert.False(search.Running)
+        End Using
+    End Sub
 End Class
