@@ -742,8 +742,8 @@ Partial Public Class PageSetupDialog
                 widthPrintZoom = CType(Math.Truncate((m_PrintDocument.DefaultPageSettings.PaperSize.Height - printMargins.Left - printMargins.Right) / docPageInfo.PageSize.Width * 100), Integer)
                 heightPrintZoom = CType(Math.Truncate((m_PrintDocument.DefaultPageSettings.PaperSize.Width - printMargins.Top - printMargins.Bottom) / docPageInfo.PageSize.Height * 100), Integer)
             Else
-                widthPrintZoom = CType(Math.Truncate((m_PrintDocument.DefaultPageSettings.PaperSize.Width - printMargins.Top - printMargins.Bottom) / docPageInfo.PageSize.Width * 100), Integer)
-                heightPrintZoom = CType(Math.Truncate((m_PrintDocument.DefaultPageSettings.PaperSize.Height - printMargins.Left - printMargins.Right) / docPageInfo.PageSize.Height * 100), Integer)
+                widthPrintZoom = CType(Math.Truncate((m_PrintDocument.DefaultPageSettings.PaperSize.Width - printMargins.Left - printMargins.Right) / docPageInfo.PageSize.Width * 100), Integer)
+                heightPrintZoom = CType(Math.Truncate((m_PrintDocument.DefaultPageSettings.PaperSize.Height - printMargins.Top - printMargins.Bottom) / docPageInfo.PageSize.Height * 100), Integer)
             End If
 
             ' Capped at 100, so fitting never enlarges the page. A zero page side gives an
