@@ -85,4 +85,33 @@ Public Class GfxWindowsTests
             Assert.False(search.Running)
         End Using
     End Sub
+
+    <Fact>
+    Public Sub PageSetupFitsASheetOnAPortraitPageBetweenItsSideMarginsAcrossAndItsTopAndBottomMarginsDown()
+        Using main As New Forms.Main()
+            Dim app = ProjectPrintTests.StartWithNewProject(main)
+            Dim sheet = CType(app.ProjectManager.ActiveDocument.Document, IDrawingDocument) ' 1100 x 850
+            sheet.PageSetup.PrintZoomOption = PrintZoomOptions.FitToOnePage
+            ' A4 portrait on the machine's printer (the README's CUPS PDF printer), narrow side margins and wide top and bottom ones.
+            Dim setup = app.DefaultPrintDocument.DefaultPageSettings
+            setup.PaperSize = app.DefaultPrintDocument.PrinterSettings.PaperSizes.Cast(Of Drawing.Printing.PaperSize)().First(Function(p) p.PaperName = "A4")
+            setup.Landscape = False
+            setup.Margins = New Drawing.Printing.Margins(25, 25, 100, 100)
+            Dim timer As New Timer With {.Interval = 100}
+            AddHandler timer.Tick,
+                Sub()
+                    Dim dialog = Application.OpenForms.OfType(Of Printing.PageSetupDialog)().FirstOrDefault()
+                    If dialog Is Nothing Then Return
+                    timer.Stop()
+                    CType(dialog.Controls.Find("OK_Button", True).Single(), Button).PerformClick()
+                    If dialog.Visible Then dialog.Close()
+                End Sub
+            timer.Start()
+            app.ShowPageSetup() ' File › Print › Page Setup, OK
+            timer.Dispose()
+
+            ' Across (827 - 25 - 25) / 1100 = 70 %, down (1169 - 100 - 100) / 850 = 114 %: the sheet fits at 70 %.
+            Assert.Equal(70, sheet.PageSetup.PrintZoomValue)
+        End Using
+    End Sub
 End Class
