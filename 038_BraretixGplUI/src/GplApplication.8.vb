@@ -518,7 +518,7 @@ Partial Public Class GplApplication
             m_StatusBar.Visible = False
             m_DockManager.UnpinAll()
             m_FormStateManager.SetFullScreen()
-            m_MainForm.FormBorderStyle = FormBorderStyle.Sizable
+            m_MainForm.FormBorderStyle = FormBorderStyle.None
             m_ToolBars.Ribbon.DisplayMode = RibbonDisplayMode.MinimizedToTabs
 
             ' resume to normal mode
@@ -527,7 +527,7 @@ Partial Public Class GplApplication
             ' restore toolbars
             m_ToolBars.Ribbon.FileMenuStyle = FileMenuStyle.ApplicationMenu
             m_StatusBar.Visible = True
-            m_MainForm.FormBorderStyle = FormBorderStyle.None
+            m_MainForm.FormBorderStyle = FormBorderStyle.Sizable
             m_ToolBars.Ribbon.DisplayMode = If(m_FormStateManager.RibbonMinimized, RibbonDisplayMode.MinimizedToTabs, RibbonDisplayMode.Standard)
             m_FormStateManager.Restore()
         End If
