@@ -61,6 +61,23 @@ Public Class GfxWindowsTests
     End Sub
 
     <Fact>
+    Public Sub FullScreenShowsTheWindowWithoutBorderAndLeavingItGivesTheBorderBack()
+        Using main As New Forms.Main()
+            Dim app = ProjectPrintTests.StartWithNewProject(main)
+            Dim fullScreen = CType(app.ToolBars.Tools("FullScreen"), Infragistics.Win.UltraWinToolbars.StateButtonTool)
+            Dim border = main.FormBorderStyle
+
+            fullScreen.Checked = True ' View › Full Screen
+            Application.DoEvents()
+            Assert.Equal(FormBorderStyle.None, main.FormBorderStyle)
+
+            fullScreen.Checked = False
+            Application.DoEvents()
+            Assert.Equal(border, main.FormBorderStyle)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub ANewProjectWaitsForTheRunningSearchOfTheOldOneToEnd()
         Using main As New Forms.Main()
             Dim app = ProjectPrintTests.StartWithNewProject(main)
