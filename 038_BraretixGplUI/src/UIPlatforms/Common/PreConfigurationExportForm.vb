@@ -57,8 +57,9 @@ Public Class PreConfigurationExportForm
 			End If
 		End If
 
-		' Overwriting replaces only ConfigurationData; the existing name and type are kept.
+		' Overwriting keeps the existing name and replaces the type and the data.
 		If configuration IsNot Nothing Then
+			configuration.ConfigurationType.Value = Me.Resource.GetType().FullName
 			configuration.ConfigurationData.Value = ObjectXmlHelper.WriteToXml(Me.Resource)
 		Else
 			configuration = New PreConfiguration(configurationName, Me.Resource.GetType().FullName, ObjectXmlHelper.WriteToXml(Me.Resource))
