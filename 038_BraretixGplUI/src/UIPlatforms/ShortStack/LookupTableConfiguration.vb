@@ -124,8 +124,9 @@ Partial Public Class LookupTableConfiguration
     Private Sub LookupTableConfiguration_FormClosed(sender As Object, e As FormClosedEventArgs) Handles Me.FormClosed
 
         For i = 0 To m_PanelNumberOfRows - 1
-            ' Each row adds three controls in order: label, input editor, output editor. Index i *
-            ' 3 + 1 is row i's input editor, the one that carries OnValidation.
+            ' Each row adds three controls in order: label, input editor, output editor (the state
+            ' box in StateTextMode). Index i * 3 + 1 is row i's input editor, the one that carries
+            ' OnValidation.
             RemoveHandler DirectCast(pepValues.Controls(i * 3 + 1), NumericPropertyEditor).BoundProperty.ValueChanged, AddressOf OnValidation
         Next
 
@@ -291,7 +292,7 @@ Partial Public Class LookupTableConfiguration
 
             For j As Integer = 0 To 1
 
-                If m_LookupTableMode = LookupTableMode.NumericMode Then
+                If m_LookupTableMode = LookupTableMode.NumericMode OrElse j = 0 Then
                     Dim oneEditor As New NumericPropertyEditor() With {.UnitsDisplayMode = UnitsDisplayMode.Hidden, _
                                                                        .PropertyNameVisible = False, _
                                                                        .RangeVisible = False}
@@ -319,6 +320,16 @@ Partial Public Class LookupTableConfiguration
                         m_OutputEditors.Add(oneEditor)
                         oneEditor.ObjectToBind = m_LookupTable
                     End If
+                Else
+                    ' In StateTextMode the output column shows the state that OK writes for the row.
+                    Dim stateTextBox As New TextBox With {.Margin = New Padding(3, 0, 3, 0), .Size = New Size(122, 22), .ReadOnly = True}
+                    If value = 100 Then
+                        stateTextBox.Location = New Point(j * 135 + 75, 2 + 22 * (m_PanelNumberOfRows - 1))
+                    Else
+                        stateTextBox.Location = New Point(j * 135 + 75, 2 + 22 * (m_PanelNumberOfRows - 1) - pepValues.VerticalScroll.Value)
+                    End If
+                    stateTextBox.Text = m_PanelNumberOfRows.ToString
+                    pepValues.Controls.Add(stateTextBox)
                 End If
             Next
         Next
@@ -340,9 +351,9 @@ Partial Public Class LookupTableConfiguration
                 If m_OutputEditors.Count > 0 Then
                     m_OutputEditors.RemoveAt(m_OutputEditors.Count - 1)
                 End If
-                ' The output editor was just removed, so the last control is now this row's input
-                ' editor. Its handler must be detached before that editor is removed, and the
-                ' label goes last.
+                ' The output editor or state box was just removed, so the last control is now this
+                ' row's input editor. Its handler must be detached before that editor is removed,
+                ' and the label goes last.
                 RemoveHandler DirectCast(pepValues.Controls(pepValues.Controls.Count - 1), NumericPropertyEditor).BoundProperty.ValueChanged, AddressOf OnValidation
                 removedControl = pepValues.Controls(pepValues.Controls.Count - 1)
                 pepValues.Controls.Remove(removedControl)
