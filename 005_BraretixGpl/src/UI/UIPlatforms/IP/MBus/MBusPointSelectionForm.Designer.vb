@@ -4,6 +4,7 @@ Namespace UI.UIPlatforms.IP.MBus
 
 		Protected Overrides Sub Dispose(disposing As Boolean)
 			Me.SelectionPredicate = Nothing
+			Me.DeviceInfo = Nothing
 			m_DiscoveryManager = Nothing
 
 			MyBase.Dispose(disposing)
