@@ -2,7 +2,7 @@ Imports System.Globalization
 Imports System.Threading
 Imports Braretix.Gpl.Model.Configuration.IP.MBus
 
-''' <summary>The M-Bus plug-in's model side (005).</summary>
+''' <summary>The M-Bus plug-in (005): its model side and its point selection form.</summary>
 Public Class MBusPlatformTests
 
     <Fact>
@@ -16,5 +16,33 @@ Public Class MBusPlatformTests
             Thread.CurrentThread.CurrentCulture = culture
         End Try
     End Sub
+
+    <Fact>
+    Public Sub ADisposedPointSelectionFormNoLongerFollowsTheDevicePoints()
+        Dim device As New Braretix.Gpl.Network.Data.MBus.MBusDeviceInfo()
+        device.Points.Add(New Braretix.Gpl.Network.Data.MBus.MBusPointInfo() With {.Index = 1, .VIF = &HFB})
+        Dim tree As Windows.Forms.TreeView
+        Using form As New Braretix.Gpl.UI.UIPlatforms.IP.MBus.MBusPointSelectionForm()
+            form.Resource = New MBusDeviceResource(1)
+            form.DeviceInfo = device
+            form.Show()
+            Windows.Forms.Application.DoEvents()
+            tree = FindTree(form)
+            Assert.Equal(1, tree.Nodes.Count)
+        End Using
+        Dim count = tree.Nodes.Count
+
+        ' The device info outlives the form: a point found later is not put into the disposed form.
+        device.Points.Add(New Braretix.Gpl.Network.Data.MBus.MBusPointInfo() With {.Index = 2, .VIF = &HFB})
+        Assert.Equal(count, tree.Nodes.Count)
+    End Sub
+
+    Private Shared Function FindTree(parent As Windows.Forms.Control) As Windows.Forms.TreeView
+        For Each child As Windows.Forms.Control In parent.Controls
+            Dim tree = If(TryCast(child, Windows.Forms.TreeView), FindTree(child))
+            If tree IsNot Nothing Then Return tree
+        Next
+        Return Nothing
+    End Function
 
 End Class
