@@ -35,8 +35,7 @@ Namespace Edit.Events
       End Property
 
       Public Sub New(e As KeyEventArgs, mouse As System.Windows.Forms.MouseEventArgs, keyDown As Boolean)
-         ' Built from e.KeyCode alone, so the modifier flags of e are not part of KeyData here.
-         MyBase.New(e.KeyCode)
+         MyBase.New(e.KeyData)
          m_KeyDown = keyDown
          m_Mouse = mouse
       End Sub
