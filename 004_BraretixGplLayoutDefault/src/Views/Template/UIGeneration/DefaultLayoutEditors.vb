@@ -136,12 +136,9 @@ Namespace Views.Template.UIGeneration
                 Return m_X
             End Get
         End Property
-        ''' <summary>
-        ''' CUInt throws OverflowException when Y is negative.
-        ''' </summary>
-        Public ReadOnly Property Y As UInteger
+        Public ReadOnly Property Y As Integer
             Get
-                Return CUInt(m_Y)
+                Return m_Y
             End Get
         End Property
 
