@@ -2,7 +2,7 @@ Imports System.IO
 Imports Braretix.Gpl.Layout.Default.Documents
 Imports Braretix.Gpl.Model
 
-''' <summary>A configuration-assistant sheet (004) kept in a project that is saved and opened again, with its banner image.</summary>
+''' <summary>A configuration-assistant sheet (004) kept in a project that is saved and opened again, with its banner image; the header of its property groups.</summary>
 Public Class LayoutDocumentTests
 
     <Fact>
@@ -26,6 +26,20 @@ Public Class LayoutDocumentTests
             Assert.Equal("New Configuration Assistant Sheet", sheet.Name)
             Assert.NotNull(sheet.LayoutTree.ExplorerBar)
             Assert.Equal(New Drawing.Size(8, 4), sheet.LayoutTree.Banner.Image.Size)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub AGroupHeaderReleasedAboveItsLabelGivesTheNegativeY()
+        Using header = New Braretix.Gpl.Layout.Default.Views.Template.UIGeneration.DefaultLayoutLabelUIStyler().StyleGroup(Nothing, New Windows.Forms.Panel(), New Braretix.Shared.Properties.PropertyGroup("Settings"))
+            Dim panel = Assert.IsType(Of Braretix.Gpl.Layout.Default.Views.Template.UIGeneration.DefaultLayoutGroupHeaderPanel)(header)
+            Dim y As Integer = 0
+            AddHandler panel.LabelMouseUp, Sub(sender, e) y = e.Y
+
+            ' The mouse, captured by the label, is released 5 pixels above it.
+            Dim label = panel.Controls.OfType(Of Windows.Forms.Label)().Single()
+            GetType(Windows.Forms.Control).GetMethod("OnMouseUp", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(label, {New Windows.Forms.MouseEventArgs(Windows.Forms.MouseButtons.Left, 1, 10, -5, 0)})
+            Assert.Equal(-5, y)
         End Using
     End Sub
 
