@@ -119,11 +119,12 @@ Public Class AnalogValueAlarmConfigurator
     ''' </summary>
     Private Sub LowLimitValueChanged(ByVal sender As Object, ByVal e As PropertyValueChangedEventArgs) Handles m_LowLimitProperty.ValueChanged
         Dim parent As BacnetAlarmParametersProperty = CType(e.Property.Owner, BacnetAlarmParametersProperty)
-        ' Equal limits pass both checks. A valid low limit clears the error that
+        ' Equal limits pass both checks. A valid low limit clears its own error and the error that
         ' HighLimitValueChanged may have left on the high limit.
         If (e.NewValue > parent.HighLimit.Value) Then
             Me.npeLowLimit.CustomError = "Low limit must be less than high limit."
         Else
+            Me.npeLowLimit.CustomError = String.Empty
             Me.npeHighLimit.CustomError = String.Empty
         End If
     End Sub
@@ -133,11 +134,12 @@ Public Class AnalogValueAlarmConfigurator
     ''' </summary>
     Private Sub HighLimitValueChanged(ByVal sender As Object, ByVal e As PropertyValueChangedEventArgs) Handles m_HighLimitProperty.ValueChanged
         Dim parent As BacnetAlarmParametersProperty = CType(e.Property.Owner, BacnetAlarmParametersProperty)
-        ' A valid high limit clears the error that LowLimitValueChanged may have left on the low
-        ' limit.
+        ' A valid high limit clears its own error and the error that LowLimitValueChanged may have
+        ' left on the low limit.
         If (e.NewValue < parent.LowLimit.Value) Then
             Me.npeHighLimit.CustomError = "High limit must be greater than low limit."
         Else
+            Me.npeHighLimit.CustomError = String.Empty
             Me.npeLowLimit.CustomError = String.Empty
         End If
     End Sub
