@@ -402,8 +402,11 @@ Public Partial Class BacnetUnitPropertyEditor
     End Sub
 
     Private Sub BringUnitInView(ByVal unitToDisplay As Unit)
-        ' Relies on each unit node's Key being its ID as a string.
-        m_UnitTreeView.GetNodeByKey(unitToDisplay.Id.ToString()).Selected = True
+        ' Relies on each unit node's Key being its ID as a string. Returns without a selection
+        ' when no node has that key, for example a unit whose group is not in RestrictedGroups.
+        Dim unitNode As UltraTreeNode = m_UnitTreeView.GetNodeByKey(unitToDisplay.Id.ToString())
+        If unitNode Is Nothing Then Return
+        unitNode.Selected = True
         m_UnitTreeView.SelectedNodes(0).BringIntoView()
     End Sub
 
