@@ -1,10 +1,22 @@
 Imports System.Windows.Forms
 Imports Braretix.Gpl.Model.Configuration.Bacnet
 Imports Braretix.Gpl.UI.UIPlatforms.Bacnet
+Imports Braretix.Network.Data.Units
 Imports Braretix.Network.Win
+Imports Braretix.Shared.Properties
+Imports Infragistics.Win.UltraWinEditors
 
 ''' <summary>The BACnet configurators and editors of 038, bound to a resource or property the way their forms bind them.</summary>
 Public Class BacnetConfiguratorTests
+
+    ''' <summary>The unit editor with its drop-down opening, as the combo raises it when the user clicks it.</summary>
+    Private Class DroppingUnitEditor
+        Inherits BacnetUnitPropertyEditor
+
+        Public Sub OpenDropDown()
+            BeforeEditorButtonDropDown(GetActiveControl(), New BeforeEditorButtonDropDownEventArgs(Nothing, Nothing))
+        End Sub
+    End Class
 
     <Fact>
     Public Sub CorrectingALowLimitAboveTheHighLimitClearsItsError()
@@ -33,6 +45,25 @@ Public Class BacnetConfiguratorTests
             lowLimit.PerformValidation()
             Assert.Equal(30.0, CDbl(value.AlarmParameters.LowLimit.Value))
             Assert.Equal(String.Empty, lowLimit.EffectiveError)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub OpeningTheUnitsOfAGroupLeftOutSelectsNoUnit()
+        Dim owner As New Component("Sensor")
+        Dim unitId As New GenericProperty(Of Integer)(owner, "ObjectUnit", EngineeringUnits.DegreesCelsius)
+        owner.AddProperty(unitId)
+        Using form As New Form()
+            ' As on the VAV pressure form: only pressure units are offered.
+            Dim editor As New DroppingUnitEditor() With {.RestrictedGroups = "Pressure"}
+            form.Controls.Add(editor)
+            form.Show()
+            editor.BoundProperty = unitId
+            Application.DoEvents()
+
+            editor.OpenDropDown()
+            Assert.Equal("Degrees Celsius", editor.SelectedUnit.Name)
+            Assert.Equal(CInt(EngineeringUnits.DegreesCelsius), unitId.Value)
         End Using
     End Sub
 
