@@ -206,7 +206,7 @@ Partial Public Class SmartVueSceneConfigurator
         Select Case currentScene.SceneFunction.Value
             Case SmartVueSceneFunction.NormalDisplay
                 InitializeControlsInNormalDisplay(currentScene)
-            Case SmartVueSceneFunction.EditWithUpAndDown, SmartVueSceneFunction.UseRotarySelector
+            Case SmartVueSceneFunction.EditWithUpAndDown, SmartVueSceneFunction.DisplayEditWithUpAndDown, SmartVueSceneFunction.UseRotarySelector
                 InitializeControlsInEditDisplay(currentScene)
             Case SmartVueSceneFunction.EditInternalConfiguration
                 InitializeControlsInEditInternalConfiguration(currentScene)

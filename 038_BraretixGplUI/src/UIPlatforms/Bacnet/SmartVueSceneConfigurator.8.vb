@@ -83,9 +83,9 @@ Namespace UIPlatforms.Bacnet
         IIf(scene.SceneType = SmartVueSceneType.ReadOnly, PropertyEditorDisplayMode.Readonly, PropertyEditorDisplayMode.Standard)
       epeEditedSceneRegisters.DisplayMode =
         IIf(scene.SceneType = SmartVueSceneType.ReadOnly, PropertyEditorDisplayMode.Readonly, PropertyEditorDisplayMode.Standard)
-      ' The edited-registers editor appears only for Display scenes, which are the "Display and
-      ' Edit" kind.
-      epeEditedSceneRegisters.ProgrammerVisible = (scene.SceneFunction.Value = SmartVueSceneFunction.NormalDisplay)
+      ' The edited-registers editor appears only for "Display and Edit" scenes; a plain edit scene
+      ' uses the scene registers alone.
+      epeEditedSceneRegisters.ProgrammerVisible = (scene.SceneFunction.Value = SmartVueSceneFunction.DisplayEditWithUpAndDown)
 
       tpeSceneRegisters.ProgrammerVisible = False
       ' Calibration scenes hide the real-time edit option. Each label's visibility follows its
