@@ -499,7 +499,7 @@ Partial Public Class IPSmartVueSceneConfigurator
         Select Case scene.SceneFunction.Value
             Case SmartVueSceneFunction.NormalDisplay
                 InitializeControlsInNormalDisplay(scene)
-            Case SmartVueSceneFunction.EditWithUpAndDown, SmartVueSceneFunction.UseRotarySelector
+            Case SmartVueSceneFunction.EditWithUpAndDown, SmartVueSceneFunction.DisplayEditWithUpAndDown, SmartVueSceneFunction.UseRotarySelector
                 InitializeControlsInEditDisplay(scene)
             Case SmartVueSceneFunction.EditInternalConfiguration
                 InitializeControlsInEditInternalConfiguration(scene)
