@@ -273,7 +273,8 @@ Namespace Configuration.Bacnet
 		''' Set all the objects type without changing the obejct names
 		''' </summary>
 		Private Sub SetInputObjectTypeAndVisibilities()
-			For Each inputType As SmartVueInputType In [Enum].GetValues(GetType(SmartVueInputType))
+			' The module has objects for the first input types only, SpaceTemp to Motion.
+			For Each inputType As SmartVueInputType In [Enum].GetValues(GetType(SmartVueInputType)).Cast(Of SmartVueInputType)().Take(Me.ModuleObjects.Elements.Count)
 				Dim objectParams = CType(Me.ModuleObjects.Elements(CInt(inputType)), BacnetObjectAndAlarmParametersProperty)
 				' An object is visible only if the model supports its input and Index is not
 				' negative. ObjectType is 1 for Motion and 0 for the analog inputs, matching
