@@ -67,4 +67,44 @@ Public Class BacnetConfiguratorTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub TheComSensorsMacAddressSceneOpensOnTheDisplayAndEditPage()
+        Dim port As Integer
+        Dim standIn = StartBcpStandIn(port)
+        Try
+            Using server As New Braretix.Network.Data.Bacnet.BacnetObjectServer() With {.AutoLoadNetworkTree = True}, main As New Braretix.Gpl.UI.Forms.Main()
+                server.Open(New System.Net.IPEndPoint(System.Net.IPAddress.Loopback, port), "admin", "admin")
+                Dim app = ProjectPrintTests.StartWithNewProject(main)
+                Dim platform As New Braretix.Gpl.Model.Platforms.Bacnet.BacnetPlatform(server.Networks("BACnet").DeviceFolders("Floor 1").Devices("Controller1"), Nothing)
+                GetType(Braretix.Gpl.UI.GplApplication).GetField("m_DevicePlatform", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).SetValue(app, platform) ' as connecting to Controller1 gives it
+                app.ProjectManager.Project.SetDevicePlatform(platform)
+                Dim comSensor = app.ProjectManager.Project.ResourceManager.CreateNextResource(GetType(BacnetSmartVueModuleResource))
+                ' As the resource tree's "Configure Scenes..." opens the form, shown without its modal loop.
+                Using form As New BacnetSmartVueConfiguration() With {.Application = app, .Resource = comSensor}
+                    form.Show()
+                    Application.DoEvents()
+                    Dim configurator = CType(form.Controls.Find("SmartVueSceneConfigurator1", True).Single(), SmartVueSceneConfigurator)
+                    Dim macAddressScene = configurator.SceneManager.GetAllScenes().Single(Function(s) s.SceneType = Braretix.Gpl.Model.Configuration.Common.SmartVueSceneType.EditMacAddress)
+                    Dim nodes As New List(Of Infragistics.Win.UltraWinTree.UltraTreeNode)
+                    Dim collect As Action(Of Infragistics.Win.UltraWinTree.TreeNodesCollection) = Nothing
+                    collect = Sub(c)
+                                  For Each n As Infragistics.Win.UltraWinTree.UltraTreeNode In c
+                                      nodes.Add(n)
+                                      collect(n.Nodes)
+                                  Next
+                              End Sub
+                    collect(CType(configurator.Controls.Find("utwMenu", True).Single(), Infragistics.Win.UltraWinTree.UltraTree).Nodes)
+                    nodes.Single(Function(n) n.Tag Is macAddressScene).Selected = True
+                    Application.DoEvents()
+
+                    Dim page = CType(configurator.Controls.Find("utabFunction", True).Single(), Infragistics.Win.UltraWinTabControl.UltraTabControl).SelectedTab.TabPage
+                    Assert.Equal("utabDisplayOrEdit", page.Name)
+                    Assert.True(CType(configurator.Controls.Find("epeEditedSceneRegisters", True).Single(), EnumPropertyEditor).ProgrammerVisible)
+                End Using
+            End Using
+        Finally
+            standIn.Kill()
+        End Try
+    End Sub
+
 End Class
