@@ -73,10 +73,7 @@ Public Class IPSmartVueConfigurationTests
     <Fact>
     Public Sub ASceneAddedTakesTheDefaultSceneTimeoutOfANewProject()
         Using main As New Forms.Main()
-            main.Show()
-            Application.DoEvents()
-            Dim app = CType(GetType(Forms.Main).GetField("m_MainUI", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(main), GplApplication)
-            app.CreateNewProject(False)
+            Dim app = ProjectPrintTests.StartWithNewProject(main)
             Dim platform As New IPPlatform(New DynamicDevice(), Nothing)
             GetType(GplApplication).GetField("m_DevicePlatform", BindingFlags.Instance Or BindingFlags.NonPublic).SetValue(app, platform)
             app.ProjectManager.Project.SetDevicePlatform(platform)

@@ -1,4 +1,3 @@
-Imports System.Reflection
 Imports System.Windows.Forms
 Imports Braretix.Gpl.Model.Configuration
 Imports Braretix.Gpl.Model.Configuration.IP
@@ -12,10 +11,7 @@ Public Class PreConfigurationExportTests
     <Fact>
     Public Sub APresetOverwrittenByAnotherKindOfResourceIsOfferedToThatKind()
         Using main As New Forms.Main()
-            main.Show()
-            Application.DoEvents()
-            Dim app = CType(GetType(Forms.Main).GetField("m_MainUI", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(main), GplApplication)
-            app.CreateNewProject(False)
+            Dim app = ProjectPrintTests.StartWithNewProject(main)
             app.ProjectManager.Project.SetDevicePlatform(New IPPlatform(New DynamicDevice(), Nothing))
             Dim holder = CType(app.ProjectManager.Project.ResourceManager.CreateInactiveResource(GetType(PreConfigurationHolderResource), 0), PreConfigurationHolderResource)
             holder.PreConfigurations.Value.Add(New PreConfiguration("Office", GetType(InternalVariableResource).FullName, "<InternalVariableResource />"))
