@@ -27,7 +27,7 @@ Public Class MBusPlatformTests
             form.DeviceInfo = device
             form.Show()
             Windows.Forms.Application.DoEvents()
-            tree = FindTree(form)
+            tree = CType(form.Controls.Find("treeView", True).Single(), Windows.Forms.TreeView)
             Assert.Equal(1, tree.Nodes.Count)
         End Using
         Dim count = tree.Nodes.Count
@@ -36,13 +36,5 @@ Public Class MBusPlatformTests
         device.Points.Add(New Braretix.Gpl.Network.Data.MBus.MBusPointInfo() With {.Index = 2, .VIF = &HFB})
         Assert.Equal(count, tree.Nodes.Count)
     End Sub
-
-    Private Shared Function FindTree(parent As Windows.Forms.Control) As Windows.Forms.TreeView
-        For Each child As Windows.Forms.Control In parent.Controls
-            Dim tree = If(TryCast(child, Windows.Forms.TreeView), FindTree(child))
-            If tree IsNot Nothing Then Return tree
-        Next
-        Return Nothing
-    End Function
 
 End Class
