@@ -85,16 +85,9 @@ Public Class BacnetConfiguratorTests
                     Application.DoEvents()
                     Dim configurator = CType(form.Controls.Find("SmartVueSceneConfigurator1", True).Single(), SmartVueSceneConfigurator)
                     Dim macAddressScene = configurator.SceneManager.GetAllScenes().Single(Function(s) s.SceneType = Braretix.Gpl.Model.Configuration.Common.SmartVueSceneType.EditMacAddress)
-                    Dim nodes As New List(Of Infragistics.Win.UltraWinTree.UltraTreeNode)
-                    Dim collect As Action(Of Infragistics.Win.UltraWinTree.TreeNodesCollection) = Nothing
-                    collect = Sub(c)
-                                  For Each n As Infragistics.Win.UltraWinTree.UltraTreeNode In c
-                                      nodes.Add(n)
-                                      collect(n.Nodes)
-                                  Next
-                              End Sub
-                    collect(CType(configurator.Controls.Find("utwMenu", True).Single(), Infragistics.Win.UltraWinTree.UltraTree).Nodes)
-                    nodes.Single(Function(n) n.Tag Is macAddressScene).Selected = True
+                    ' The scene's node in the menu tree, as the configurator finds it.
+                    Dim macAddressNode = CType(GetType(SmartVueSceneConfigurator).GetMethod("GetAssociatedTreeNode", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(configurator, {Nothing, macAddressScene}), Infragistics.Win.UltraWinTree.UltraTreeNode)
+                    macAddressNode.Selected = True
                     Application.DoEvents()
 
                     Dim page = CType(configurator.Controls.Find("utabFunction", True).Single(), Infragistics.Win.UltraWinTabControl.UltraTabControl).SelectedTab.TabPage
