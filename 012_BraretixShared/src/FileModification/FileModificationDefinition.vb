@@ -135,9 +135,9 @@ Namespace FileModification
 
 
 			For Each modif As FileModification In Modifications
-				' The XPath pass, and its single save, only runs when at least one modification or
-				' variable uses XPath mode.
-				If modif.Mode = QueryMode.XPath Then
+				' The XPath pass, and its single save, only runs when at least one modification
+				' uses XPath or Fixed mode, or a variable uses XPath mode.
+				If modif.Mode = QueryMode.XPath OrElse modif.Mode = QueryMode.Fixed Then
 					needXmlSave = True
 					Exit For
 				End If
@@ -225,7 +225,7 @@ Namespace FileModification
 
 			For Each modif As FileModification In m_Modifications
 
-				If modif.Mode = QueryMode.XPath Then
+				If modif.Mode = QueryMode.XPath OrElse modif.Mode = QueryMode.Fixed Then
 
 					' Important here to not change the copy in the config file
 					modif = modif.Clone()
