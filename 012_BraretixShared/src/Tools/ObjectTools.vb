@@ -238,6 +238,8 @@ Namespace Tools
                     ' Retrieve a child object by specifying a property.
                     If (objectMatch.Groups("ObjectPropertyName").Success) Then
                         currentObj = GetObjectFromPropertyPath(currentObjFromIntermediateResult, objectMatch.Groups("ObjectPropertyName").Value)
+                        ' A bracketed index takes that item of the collection, zero-based as in "Items(2)".
+                        If objectMatch.Groups("Index").Success Then currentObj = GetCollectionItem(currentObj, CInt(objectMatch.Groups("Index").Value))
 
                         ' If an object is retrieved. Continue.
                         If currentObj IsNot Nothing Then
