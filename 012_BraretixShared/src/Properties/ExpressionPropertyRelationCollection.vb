@@ -10,7 +10,7 @@ Namespace Properties
                     System.Collections.Generic.IEnumerable(Of ExpressionPropertyRelation)
 
 #Region "Public Properties"
-        Public ReadOnly Property Count() As Boolean
+        Public ReadOnly Property Count() As Integer
             Get
                 Return Me.m_Relations.Count
             End Get
