@@ -87,4 +87,15 @@ Public Class SharedToolsTests
         Assert.Equal({"Roof"}, found.ToArray())
     End Sub
 
+    Public Class Floor
+        Public Property Rooms As New List(Of String) From {"Hall", "Kitchen", "Roof"}
+    End Class
+
+    <Fact>
+    Public Sub QueryWithABracketedIndexTakesThatItemOfTheCollection()
+        Dim found = Braretix.Shared.Tools.ObjectTools.GetAllObjectsFromQuery(Of String)(New Floor(), "Rooms[1]")
+
+        Assert.Equal({"Kitchen"}, found.ToArray())
+    End Sub
+
 End Class
