@@ -98,4 +98,19 @@ Public Class SharedToolsTests
         Assert.Equal({"Kitchen"}, found.ToArray())
     End Sub
 
+    <Fact>
+    Public Sub FileModificationInFixedModeWritesItsValueIntoTheFile()
+        Using folder As New TempFolder()
+            Dim file As String = IO.Path.Combine(folder.Path, "site.xml")
+            IO.File.WriteAllText(file, "<site><name>North</name></site>")
+            Dim definition As New Braretix.Shared.FileModification.FileModificationDefinition()
+            definition.Modifications.Add(New Braretix.Shared.FileModification.FileModification() With {
+                .Mode = Braretix.Shared.FileModification.QueryMode.Fixed, .XPathQuery = "/site/name", .ReplaceRegexPattern = "South"})
+
+            definition.ProcessFiles(folder.Path)
+
+            Assert.Contains("<name>South</name>", IO.File.ReadAllText(file))
+        End Using
+    End Sub
+
 End Class
