@@ -293,6 +293,18 @@ Public Class SharedTests
     End Sub
 
     <Fact>
+    Public Sub RelationCollectionCountsEachRelationOnce()
+        Dim width As New ExpressionFormulaProperty(Of Integer)(Me, "Width")
+        Dim relations As New ExpressionPropertyRelationCollection()
+        Dim toLength As New ExpressionPropertyRelation(width, "Length")
+        relations.Add(toLength)
+        relations.Add(New ExpressionPropertyRelation(width, "Height"))
+        relations.Add(toLength)
+
+        Assert.Equal(2, relations.Count)
+    End Sub
+
+    <Fact>
     Public Sub EnumMemberNameRefusesNothingAsItRefusesEmptyText()
         Dim member As New Braretix.Gpl.Model.Configuration.Variables.VariableEnumMember("Low", 0)
 
