@@ -31,5 +31,20 @@ Namespace Lon.Xif
             ' Changes on every call because FieldDate reads the current time.
             Return Me(0).Value.ToString
         End Function
+        ''' <summary>
+        ''' The line has no field enum (Type is String), so its one field is written, read and
+        ''' copied directly; reading and copying leave the date, which comes from the clock.
+        ''' </summary>
+        Public Overrides Sub WriteXml(writer As System.Xml.XmlWriter)
+            If Not Enabled Then Return
+            OnCommandingAction()
+            Me(0).WriteXml(writer)
+        End Sub
+        Public Overrides Sub ReadXml(value As System.Xml.XmlElement)
+            Me(0).ReadXml(value)
+        End Sub
+        Public Overrides Sub Copy(value As Line)
+            Me(0).Copy(value(0))
+        End Sub
     End Class
 End Namespace
