@@ -92,4 +92,26 @@ Public Class XifFileTests
         Assert.Equal(1, CInt(read.HeaderLines(XifHeadLine.DeviceGeneral).Value(DeviceGeneralParameters.NonEcsDomainNumber)))
     End Sub
 
+    <Fact>
+    Public Sub HeaderLinesWithTheCopyrightLineAreWrittenToXmlAndReadBack()
+        Dim source As New XifFile()
+        source.ProgramId = New Lon.ProgramIdInfo("9FFFFF0500000404")
+        source.HeaderLines(XifHeadLine.DeviceGeneral).Value(DeviceGeneralParameters.NonEcsDomainNumber) = 1
+        Dim text As New StringWriter()
+        Using writer As New System.Xml.XmlTextWriter(text)
+            writer.WriteStartElement("Firmware")
+            source.HeaderLines.WriteXml(writer, "Lines", "Line")
+            writer.WriteEndElement()
+        End Using
+        Dim document As New System.Xml.XmlDocument()
+        document.LoadXml(text.ToString())
+
+        Dim read As New XifFile()
+        read.HeaderLines.ReadXml(document.DocumentElement, "Lines", "Line")
+
+        Assert.Contains("Copyright Braretix Controls, Inc. " & Date.Now.Year, text.ToString())
+        Assert.Equal(1, CInt(read.HeaderLines(XifHeadLine.DeviceGeneral).Value(DeviceGeneralParameters.NonEcsDomainNumber)))
+    End Sub
+
+
 End Class
