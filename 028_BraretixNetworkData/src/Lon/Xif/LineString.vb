@@ -53,5 +53,11 @@ Namespace Lon.Xif
             ' checks.
             Me(0).SetValue(Tools.ReadXmlAttribute(value, Attribute.DisplayName.Replace(" ", ""), ""))
         End Sub
+        ''' <summary>
+        ''' The line has no field enum (Type is String), so its one field is copied directly.
+        ''' </summary>
+        Public Overrides Sub Copy(value As Line)
+            Me(0).Copy(value(0))
+        End Sub
     End Class
 End Namespace
