@@ -113,5 +113,17 @@ Public Class XifFileTests
         Assert.Equal(1, CInt(read.HeaderLines(XifHeadLine.DeviceGeneral).Value(DeviceGeneralParameters.NonEcsDomainNumber)))
     End Sub
 
+    <Fact>
+    Public Sub HeaderLinesAreCopiedToAnotherXifFile()
+        Dim source As New XifFile()
+        source.ProgramId = New Lon.ProgramIdInfo("9FFFFF0500000405")
+        source.HeaderLines(XifHeadLine.DeviceGeneral).Value(DeviceGeneralParameters.NonEcsDomainNumber) = 1
+
+        Dim copy As New XifFile()
+        copy.HeaderLines.Copy(source.HeaderLines)
+
+        Assert.Equal(source.HeaderLines(XifHeadLine.ProgramID).GetLine(), copy.HeaderLines(XifHeadLine.ProgramID).GetLine())
+        Assert.Equal(1, CInt(copy.HeaderLines(XifHeadLine.DeviceGeneral).Value(DeviceGeneralParameters.NonEcsDomainNumber)))
+    End Sub
 
 End Class
