@@ -402,14 +402,14 @@ Public Class EnumTreeNode
       valueIndex = BinaryConverter.ToInt64(bytes, 0, NodeInfo.Size, Endianness.BigEndian)
     End If
 
-    valueIndex = ApplyScaleToValue(valueIndex, True)
-
     ' Values in the upper half of the 256^Size range are read as two's-complement negatives. For
-    ' Size 1, 200 becomes 200 - 256 = -56. This test runs on the value after scaling.
+    ' Size 1, 200 becomes 200 - 256 = -56. This test runs on the raw value, before scaling.
     Dim isNegativeNumber = valueIndex >= Math.Pow(256, NodeInfo.Size) / 2
     If isNegativeNumber Then
       valueIndex = -(Math.Pow(256, NodeInfo.Size) - valueIndex)
     End If
+
+    valueIndex = ApplyScaleToValue(valueIndex, True)
 
     ValidateEnumerationValueIndex(valueIndex)
   End Sub
