@@ -84,10 +84,11 @@ Namespace Lon.AX
         End Property
         Public ReadOnly Property NumberOfLonMarkObjects() As Integer
             Get
-                ' This works only while the loader is an AXLonMarkObjectCollectionLoader. Once an
-                ' XML template loader is installed the cast fails, and after
-                ' InitializeFromTemplate clears the loader there is none.
-                Return DirectCast(Me.LonMarkObjects.CollectionLoader, AXLonMarkObjectCollectionLoader).NumberOfLonMarkObjects
+                ' The count-based loader gives the count it was told. Once an XML template loader
+                ' is installed, or InitializeFromTemplate has cleared the loader, the collection
+                ' itself is counted.
+                Dim loader As AXLonMarkObjectCollectionLoader = TryCast(Me.LonMarkObjects.CollectionLoader, AXLonMarkObjectCollectionLoader)
+                Return If(loader IsNot Nothing, loader.NumberOfLonMarkObjects, Me.LonMarkObjects.Count)
             End Get
         End Property
         Public Overrides ReadOnly Property LonMarkObjects As GenericNetworkObjectCollection(Of LonMarkObject)
