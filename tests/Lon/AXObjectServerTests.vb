@@ -20,4 +20,20 @@ Public Class AXObjectServerTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub ADeviceLoadedFromItsTemplateGivesTheCountOfItsLonMarkObjects()
+        Dim port As Integer
+        Dim standIn = StartBcpStandIn(port, "LonStandIn.xml")
+        Try
+            Dim server As New Braretix.Network.Data.Lon.AX.AXObjectServer() With {.AutoLoadNetworkTree = True}
+            server.Open(New IPEndPoint(IPAddress.Loopback, port), "admin", "admin")
+            Dim device = CType(server.LoadInitialDevice("h:22"), Braretix.Network.Data.Lon.AX.AXDevice)
+            Assert.Equal(3, device.LonMarkObjects.Count)
+            Assert.Equal(3, device.NumberOfLonMarkObjects)
+            server.CloseConnection()
+        Finally
+            standIn.Kill()
+        End Try
+    End Sub
+
 End Class
