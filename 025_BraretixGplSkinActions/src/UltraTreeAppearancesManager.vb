@@ -147,9 +147,9 @@ Public Class UltraTreeAppearancesManager
     node.Override.NodeAppearance.Image = image
 
     ' The replaced image is disposed at once, unless it is the same instance being applied, so a
-    ' shared NodeImages bitmap survives when it is applied again. Disposal errors are only logged
-    ' at Debug level.
-    If previousImage IsNot Nothing AndAlso previousImage IsNot image Then
+    ' shared NodeImages bitmap survives when it is applied again, or another node of the tree still
+    ' shows it. Disposal errors are only logged at Debug level.
+    If previousImage IsNot Nothing AndAlso previousImage IsNot image AndAlso Not IsImageShown(node.Control.Nodes, previousImage) Then
 
       Try
         previousImage.Dispose()
@@ -160,6 +160,19 @@ Public Class UltraTreeAppearancesManager
     End If
 
   End Sub
+
+  ''' <summary>
+  ''' True when a node of the collection or of its subtrees shows the image, as its first left image
+  ''' or as its appearance image.
+  ''' </summary>
+  Private Function IsImageShown(ByVal nodes As Infragistics.Win.UltraWinTree.TreeNodesCollection, ByVal image As Bitmap) As Boolean
+
+    For Each item As Infragistics.Win.UltraWinTree.UltraTreeNode In nodes
+      If (item.LeftImages.Count > 0 AndAlso item.LeftImages(0) Is image) OrElse item.Override.NodeAppearance.Image Is image OrElse IsImageShown(item.Nodes, image) Then Return True
+    Next
+    Return False
+
+  End Function
 
   ''' <summary>
   ''' The owner is the form if its type has a customizable "Images" property, otherwise the nearest
