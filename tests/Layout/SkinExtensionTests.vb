@@ -43,4 +43,25 @@ Public Class SkinExtensionTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub TheSkinsNodeImagesLeaveABitmapThatANodeWithoutOneStillShows()
+        Using tree As New Infragistics.Win.UltraWinTree.UltraTree()
+            Dim folder As New Drawing.Bitmap(16, 16), skin As New Drawing.Bitmap(16, 16)
+            Drawing.Graphics.FromImage(folder).Clear(Drawing.Color.Blue)
+            Dim project = tree.Nodes.Add("Project", "Project")
+            project.Tag = New Gpl.Model.Project()
+            project.LeftImages.Add(folder)
+            Dim notes = tree.Nodes.Add("Notes", "Notes")
+            notes.Tag = "Notes"
+            notes.LeftImages.Add(folder)
+            Dim look As New Gpl.Skin.Actions.UltraAppearanceManager(Drawing.Color.White, Drawing.Color.Black, Drawing.Color.Gray, Infragistics.Win.GradientStyle.None)
+            Dim manager As New Gpl.Skin.Actions.UltraTreeAppearancesManager(look, look, look, Nothing) With {
+                .NodeImages = New Dictionary(Of String, Drawing.Bitmap) From {{GetType(Gpl.Model.Project).FullName, skin}}}
+
+            manager.Execute(tree)
+
+            Assert.Equal(Drawing.Color.Blue.ToArgb(), CType(notes.LeftImages(0), Drawing.Bitmap).GetPixel(8, 8).ToArgb())
+        End Using
+    End Sub
+
 End Class
