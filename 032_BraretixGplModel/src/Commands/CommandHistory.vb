@@ -63,15 +63,15 @@ Namespace Commands
 		End Property
 
 		''' <summary>
-		''' Example: with three commands and CurrentCommand at index 1, 1 &lt; 2 gives True; at
-		''' index 2 it gives False. With no current command, any recorded command counts.
+		''' CurrentCommand is the oldest undone command, so any listed current command can be
+		''' redone. With no current command nothing is undone.
 		''' </summary>
 		Public ReadOnly Property CanRedo() As Boolean
 			Get
 				If (Me.CurrentCommand Is Nothing) Then
-					Return (Me.CommandsStackLenght > 0)
+					Return False
 				Else
-					If (Me.Commands.IndexOf(Me.CurrentCommand) < (Me.CommandsStackLenght - 1)) Then
+					If (Me.Commands.IndexOf(Me.CurrentCommand) <> -1) Then
 						Return True
 					Else
 						Return False
@@ -96,8 +96,8 @@ Namespace Commands
 		''' <para>Initializes the list of <see cref="Command"/> objects.</para>
 		''' </summary>
 		Public Sub Clear()
-			' Resetting this makes the next Undo start from the newest command and the next Redo
-			' from the oldest.
+			' Resetting this makes the next Undo start from the newest command, with nothing to
+			' redo.
 			_CurrentCommand = Nothing
 			If m_CommandStack Is Nothing Then
 				m_CommandStack = New List(Of Command)()
@@ -111,8 +111,9 @@ Namespace Commands
 		''' <param name="command">The <see cref="Command"/> object.</param>
 		''' <seealso cref="CommandHistory.Clear"/>
 		Public Sub Add(ByVal command As Command)
-			' Before any undo (no current command) the command is always recorded. After an undo,
-			' while CanRedo is True, the command is not recorded and CommandExecuted is not raised.
+			' While nothing is undone (no current command) the command is always recorded. After an
+			' undo, while CanRedo is True, the command is not recorded and CommandExecuted is not
+			' raised.
 			If (Me.CurrentCommand Is Nothing) OrElse Not Me.CanRedo() Then
 				Me.m_CommandStack.Add(command)
 				RaiseEvent CommandExecuted(Me, EventArgs.Empty)
@@ -197,20 +198,21 @@ Namespace Commands
 			Dim index As Integer
 
 			If Me.CurrentCommand Is Nothing Then
-				' With no current command, redo starts at the first entry; an empty list makes the
-				' indexer throw.
-				index = 0
+				' With no current command nothing is undone, so there is nothing to redo.
+				Return
 			Else
-				' If CurrentCommand is no longer listed, IndexOf gives -1, so the index becomes 0
-				' and the first command is redone.
-				index = (Me.Commands.IndexOf(Me.CurrentCommand) + 1)
+				' CurrentCommand is the oldest undone command, so it is the one redone. If it is no
+				' longer listed, IndexOf gives -1 and nothing is redone.
+				index = Me.Commands.IndexOf(Me.CurrentCommand)
 				If (index = -1) OrElse (index >= Me.CommandsStackLenght) Then
 					Return
 				End If
 			End If
 
-			_CurrentCommand = m_CommandStack(index)
 			Me.CurrentCommand.Redo()
+			' The next command, still undone, becomes current; after the newest none is, so the
+			' next Undo starts from the newest again.
+			_CurrentCommand = If(index + 1 < Me.CommandsStackLenght, m_CommandStack(index + 1), Nothing)
 
 		End Sub
 
