@@ -22,4 +22,27 @@ Public Class CommandHistoryTests
         Assert.Equal(3, executed)
     End Sub
 
+    <Fact>
+    Public Sub RedoBringsBackTheEditsUndoneOneAfterAnother()
+        Dim sheet As New DrawingDocument("Sheet")
+        Dim history As New CommandHistory()
+        history.Clear()
+        Dim blocks As Absolute() = {New Absolute(), New Absolute(), New Absolute()}
+        For Each block In blocks
+            sheet.Shapes.Add(block)
+            history.Add(New AddShape(sheet, block))
+        Next
+
+        history.Undo()
+        history.Undo()
+        history.Redo()
+        Assert.Equal(blocks.Take(2), sheet.Shapes.OfType(Of Absolute)())
+        history.Undo()
+        Assert.Equal(blocks.Take(1), sheet.Shapes.OfType(Of Absolute)())
+        history.Redo()
+        history.Redo()
+        Assert.Equal(blocks, sheet.Shapes.OfType(Of Absolute)())
+        Assert.False(history.CanRedo)
+    End Sub
+
 End Class
