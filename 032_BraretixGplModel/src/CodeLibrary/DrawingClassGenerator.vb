@@ -1127,14 +1127,15 @@ Public Class DrawingClassGenerator
             Else
                 ' Enum-typed properties are stored as IntegerProperty but exposed with the enum
                 ' type. For "Enum:Mode(Off:0, On:1)" with default "Off", the attribute is
-                ' DefaultValue(GetType(Mode), "Off") and the stored default is CInt(Mode.Off).
+                ' DefaultValue(GetType(Mode), "Off") and the stored default is CInt(Mode.Off). Without
+                ' a default, neither is written.
                 propertyType = "IntegerProperty"
-                defaultValueString = "CInt(" + enumInfo.EnumName + "." + propertyInfo.DefaultValue + ")"
+                defaultValueString = If(String.IsNullOrEmpty(propertyInfo.DefaultValue), Nothing, "CInt(" + enumInfo.EnumName + "." + propertyInfo.DefaultValue + ")")
                 Me.GenerateBlockProperty(propertyInfo.Name, _
                     enumInfo.EnumName, _
                     "IntegerProperty", _
                     propertyInfo.Browsable, propertyInfo.Description, _
-                    "GetType(" + enumInfo.EnumName + "), """ + propertyInfo.DefaultValue + """")
+                    If(defaultValueString Is Nothing, Nothing, "GetType(" + enumInfo.EnumName + "), """ + propertyInfo.DefaultValue + """"))
                 Me.m_EnumsToGenerate.Add(enumInfo)
             End If
 
