@@ -7,7 +7,7 @@ Imports Braretix.Gpl.UI
 Imports Braretix.Gpl.UI.Panes.CodeLibrary
 Imports Braretix.Network.Data
 
-''' <summary>GFX's (038) code library: a selection saved as a snippet into a chosen folder, inserted on another sheet, exported and imported again.</summary>
+''' <summary>GFX's (038) code library: a selection saved as a snippet into a chosen folder, inserted on another sheet, exported and imported again; a block class written from a snippet (032's DrawingClassGenerator, as the Toolbox Builder runs it).</summary>
 Public Class CodeLibrarySnippetTests
 
     <Fact>
@@ -80,6 +80,24 @@ Public Class CodeLibrarySnippetTests
                 If File.Exists(exported) Then File.Delete(exported)
                 folder.Remove()
             End Try
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub AClassWrittenFromASnippetGivesNoDefaultToAnEnumPropertyDescribedWithoutOne()
+        Using folder As New TempFolder()
+            ' The block's description declares a property of the class, as a user writes it before Build › Build Toolbox.
+            Dim block As New Shapes.Blocks.Absolute() With {.Description = "Prop:Name=Mode;DataType=Enum:Mode(Off:0, On:1);LinkType=Direct;TargetName=Mode;"}
+            Dim snippetFile = Path.Combine(folder.Path, "ModeBlock" & Braretix.Gpl.Info.Odm.OdmInfo.CodeSnippetSaveExtensions)
+            CodeLibraryStreamManager.Instance.SaveSnippet(CodeSnippetPlaceHolder.BuildFromObjects(New Shapes.GraphicalObjectCollection() From {block}, New IPPlatform(New DynamicDevice(), Nothing)), snippetFile)
+            Dim classFile = Path.Combine(folder.Path, "ModeBlock.vb")
+
+            Call New Braretix.Gpl.ToolboxBuilder.ClassLoader.Model.SnippetLoader().GenerateClass(snippetFile, classFile, "ModeBlock", "Tools", "ModeBlock", True, "Nothing", System.Drawing.Color.Empty, Shapes.Blocks.BlockCategory.User, False, Nothing)
+
+            Dim code = File.ReadAllText(classFile)
+            Assert.Contains("Me.Properties.Add(New IntegerProperty(""Mode""))", code)
+            Assert.DoesNotContain("Mode.)", code)
+            Assert.DoesNotContain("DefaultValue(GetType(Mode)", code)
         End Using
     End Sub
 
