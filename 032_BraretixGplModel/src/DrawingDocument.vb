@@ -710,9 +710,8 @@ Public Class DrawingDocument
     End Function
 
     Public Shared Function GetPixelSizeOnMeasurementSystem(ByVal width As String, ByVal height As String, ByVal unit As MeasurementSystem) As Size
-        ' Size.Empty is returned only when neither string is numeric. If just one is numeric, CSng
-        ' on the other throws InvalidCastException.
-        If Not IsNumeric(width) AndAlso Not IsNumeric(height) Then
+        ' Size.Empty is returned when either string is not numeric.
+        If Not IsNumeric(width) OrElse Not IsNumeric(height) Then
             Return Size.Empty
         ElseIf unit = MeasurementSystem.US Then
             Return GetPixelSizeOnInch(width, height)
