@@ -55,17 +55,17 @@ Namespace Compilation.Bacnet
                     ' on whatever the outcome.
                     dbService.ReadPropertyFromDatabaseFallbackEnabled = False
                 End If
-                programObject.SendProgramChangeRequest(ProgramRequest.Halt)
                 'Send the code.
                 Dim codeBinaryContent As Byte() = DirectCast(output, StackBasedOutput).ByteCode
                 ' Six bytes of the entry are not available to the code. For example, a 4096-byte
                 ' entry accepts at most 4090 bytes.
                 Dim maximumCodeSize = codeMapEntry.TotalLength - 6
                 If codeBinaryContent.Length > maximumCodeSize Then
-                    ' Thrown after Halt, so Restart is never sent. The exception propagates to the
-                    ' caller, and only the fallback flag is restored.
+                    ' Thrown before Halt, so the device's program runs on. The exception propagates
+                    ' to the caller, and only the fallback flag is restored.
                     Throw New CompiledCodeTooLargeException(String.Format(My.Resources.Model_Strings.General_CompiledCodeTooLarge, codeBinaryContent.Length, maximumCodeSize), codeBinaryContent.Length, maximumCodeSize)
                 End If
+                programObject.SendProgramChangeRequest(ProgramRequest.Halt)
 
                 Dim traceSource = NLog.LogManager.GetLogger("PlatformTraceSource")
                 traceSource.Info(String.Format(My.Resources.Model_Strings.NeuronChipOutputSender_InternalSendOutputToDevice_SendCompiledCode, codeBinaryContent.Length))
