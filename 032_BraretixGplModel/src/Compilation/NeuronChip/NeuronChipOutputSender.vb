@@ -45,13 +45,13 @@ Namespace Compilation.NeuronChip
                 fileTransfer.Data = CType(output, Braretix.Gpl.Model.Compilation.StackBased.StackBasedOutput).ByteCode
                 LogManager.GetLogger("PlatformTraceSource").Info(String.Format(My.Resources.Model_Strings.NeuronChipOutputSender_InternalSendOutputToDevice_SendCompiledCode, fileTransfer.DataLength))
 
-                ' Prepare the object for update and send the code.
-                program.SendRequest(ObjectRequest.OfflineForDownload)
-                ' The 12282-byte limit is checked only after the offline request has been sent. A
-                ' throw here means the file is never written.
+                ' The 12282-byte limit is checked before the offline request is sent. A throw here
+                ' means the program object is left as it was and the file is never written.
                 If fileTransfer.DataLength > 12282 Then
                     Throw New CompiledCodeTooLargeException(String.Format(My.Resources.Model_Strings.General_CompiledCodeTooLarge, fileTransfer.DataLength, 12282), fileTransfer.DataLength, 12282)
                 End If
+                ' Prepare the object for update and send the code.
+                program.SendRequest(ObjectRequest.OfflineForDownload)
                 CType(platform.Device, LonDevice).WriteFtpFile(fileTransfer)
 
                 ' Update the object now.
