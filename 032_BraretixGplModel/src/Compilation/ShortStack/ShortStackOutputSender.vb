@@ -48,17 +48,16 @@ Namespace Compilation.ShortStack
                 Dim trace As Logger = LogManager.GetLogger("PlatformTraceSource")
                 trace.Info(String.Format(My.Resources.Model_Strings.NeuronChipOutputSender_InternalSendOutputToDevice_SendCompiledCode, codeToSend.DataLength))
 
-                'Before trying to change the code in the device we have to change the boot mode of the node
-                nsPlatform.SendProgramChangeRequest(ObjectRequest.PrepareDownload)
-
                 ' For example, a TotalLength of 1024 leaves 1018 bytes for byte code.
                 Dim maxAvailableFileSize As Integer = memoryMapEntry.TotalLength - 6 'no need to check that => 6 is the CRC-16 data size.
 
-                ' This check runs after PrepareDownload, so a too-large file is rejected with the
-                ' device already in download preparation.
+                ' This check runs before PrepareDownload, so a too-large file is rejected with the
+                ' device's program still running.
                 If codeToSend.DataLength > maxAvailableFileSize Then
                     Throw New CompiledCodeTooLargeException(String.Format(My.Resources.Model_Strings.General_CompiledCodeTooLarge, codeToSend.DataLength, maxAvailableFileSize), codeToSend.DataLength, maxAvailableFileSize)
                 Else
+                    'Before trying to change the code in the device we have to change the boot mode of the node
+                    nsPlatform.SendProgramChangeRequest(ObjectRequest.PrepareDownload)
                     'Send the compiled code file to the device.
                     platform.Device.GetService(Of ILonService)().WriteFtpFile(codeToSend)
                     'Reset project information:
