@@ -4,8 +4,8 @@ Imports Braretix.Network.Data.Bacnet
 Imports Braretix.Network.Data.Bacnet.Services
 
 ''' <summary>
-''' GFX's Build And Send against the device emulator (017, model Emulator) with a program that does not build: the
-''' program the device runs goes on.
+''' GFX's Build And Send against the device emulator (017, model Emulator) with a program that does not build, and against
+''' the BCP stand-in's BACnet controller with a program too large for it: the program the device runs goes on.
 ''' </summary>
 Public Class FailedBuildAndSendTests
 
@@ -36,6 +36,50 @@ Public Class FailedBuildAndSendTests
             Assert.Equal(7.75F, presentValue())
             Assert.Empty(session.Dialogs)
         End Using
+    End Sub
+
+    ''' <summary>
+    ''' Build And Send to the BCP stand-in's BACnet controller (Controller1, over BACnet AX) of a program that builds but
+    ''' whose code is larger than the device's code file takes: the send fails and the program the device runs goes on.
+    ''' </summary>
+    <Fact>
+    Public Sub CodeTooLargeForTheBacnetControllerLeavesItsProgramRunning()
+        Dim port As Integer
+        Dim standIn = StartBcpStandIn(port)
+        Try
+            Using server As New BacnetObjectServer() With {.AutoLoadNetworkTree = True}
+                server.Open(New Net.IPEndPoint(Net.IPAddress.Loopback, port), "admin", "admin")
+                Dim device = server.Networks("BACnet").DeviceFolders("Floor 1").Devices("Controller1")
+                Dim platform As New Braretix.Gpl.Model.Platforms.Bacnet.BacnetPlatform(device, Nothing)
+                Dim project As New Project()
+                project.SetDevicePlatform(platform)
+                Dim sheet As New DrawingDocument("Main")
+                project.Documents.Add(sheet)
+                ' A long chain of additions into an analog value: little RAM, much code.
+                Dim previous As IOutputPort = Nothing
+                For i = 1 To 700
+                    Dim constant As New InternalConstantNumeric(i), add As New Add()
+                    sheet.Shapes.Add(constant)
+                    sheet.Shapes.Add(add)
+                    Block.CreateLink(If(previous, CType(constant.OutputPorts(0), IOutputPort)), CType(add.InputPorts("Input1"), IInputPort))
+                    Block.CreateLink(CType(constant.OutputPorts(0), IOutputPort), CType(add.InputPorts("Input2"), IInputPort))
+                    previous = CType(add.OutputPorts(0), IOutputPort)
+                Next
+                Dim analogValue As New Braretix.Gpl.Model.Shapes.Blocks.Bacnet.BacnetAnalogValue()
+                sheet.Shapes.Add(analogValue)
+                Block.CreateLink(previous, CType(analogValue.InputPorts("Input"), IInputPort))
+                Dim compiler = platform.CreateCompiler()
+                compiler.CompileProject(project)
+                Assert.True(compiler.Output.CompilationSucceeded, String.Join(Environment.NewLine, compiler.Output.Errors.Select(Function(e) e.Message)))
+                Assert.True(compiler.Output.CodeSize > compiler.MaximumCodeSize)
+
+                Assert.Throws(Of Braretix.Gpl.Model.Compilation.CompiledCodeTooLargeException)(Sub() platform.CreateOutputSender().SendCompilationOutputToDevice(compiler.Output, platform, project))
+                Dim service = device.GetService(Of IBacnetService)()
+                Assert.Equal("Running", service.ReadObjectProperty(New ObjectIdentifier(ObjectType.Program, 1), PropertyIdentifier.ProgramState, GetType(ProgramState)).ToString())
+            End Using
+        Finally
+            standIn.Kill()
+        End Try
     End Sub
 
 End Class
