@@ -51,6 +51,39 @@ Public Class GfxLonBuildTests
             End Sub)
     End Sub
 
+    ''' <summary>
+    ''' Build And Send to the ShortStack controller over LonWorks AX of a program that builds but whose code is larger than the
+    ''' device's code file takes: the send fails and the device's program loader goes on running its program.
+    ''' </summary>
+    <Fact>
+    Public Sub CodeTooLargeForTheShortStackControllerLeavesItsProgramRunning()
+        WithGfxOnLonWorksAX(
+            Sub(app, main, dialogs)
+                Dim sheet = app.ProjectManager.Project.Documents.OfType(Of Braretix.Gpl.Model.DrawingDocument)().First()
+                Dim input As New Braretix.Gpl.Model.Shapes.Blocks.ShortStack.ShortStackNetworkVariableInput(), output As New Braretix.Gpl.Model.Shapes.Blocks.ShortStack.ShortStackNetworkVariableOutput()
+                sheet.Shapes.Add(input)
+                sheet.Shapes.Add(output)
+                ' A long chain of additions: little RAM, much code.
+                Dim previous = input.OutputPorts(0)
+                For i = 1 To 700
+                    Dim constant As New Braretix.Gpl.Model.Shapes.Blocks.InternalConstantNumeric(i), add As New Braretix.Gpl.Model.Shapes.Blocks.Add()
+                    sheet.Shapes.Add(constant)
+                    sheet.Shapes.Add(add)
+                    Braretix.Gpl.Model.Shapes.Blocks.Block.CreateLink(previous, add.InputPorts("Input1"))
+                    Braretix.Gpl.Model.Shapes.Blocks.Block.CreateLink(constant.OutputPorts(0), add.InputPorts("Input2"))
+                    previous = add.OutputPorts(0)
+                Next
+                Braretix.Gpl.Model.Shapes.Blocks.Block.CreateLink(previous, output.InputPorts(0))
+                Assert.False(app.CompileProject(True, False, True))
+                Dim compiler = app.DevicePlatform.Compiler
+                Assert.True(compiler.Output.CompilationSucceeded)
+                Assert.True(compiler.Output.CodeSize > compiler.MaximumCodeSize)
+                Dim status = CType(CType(CType(app.DevicePlatform, Braretix.Gpl.Model.Platforms.ShortStack.ShortStackPlatform).GetProgramObject(), Braretix.Network.Data.Lon.ILonObject).GetObjectFromQuery("NetworkVariables:ProgrammaticName=nvoProgramStatus", False), Braretix.Network.Data.Lon.INetworkVariable)
+                status.Refresh()
+                Assert.Equal(Braretix.Gpl.Model.Platforms.ShortStack.ShortStackProgramState.Running, CType(CType(status.RootFieldNode.GetNodeFromPath("state"), Braretix.Network.Data.Lon.Drf.EnumTreeNode).NumericValue, Braretix.Gpl.Model.Platforms.ShortStack.ShortStackProgramState))
+            End Sub)
+    End Sub
+
     ''' <summary>Build And Send, then the code the build made, as the device's code file (the template's CompiledCode entry) holds it.</summary>
     Private Shared Function SendAndReadBack(app As GplApplication) As Byte()
         Assert.True(app.CompileProject(True, False, True))
