@@ -223,8 +223,8 @@ Namespace Configuration.Bacnet
         End Function
 
         ''' <summary>
-        ''' ObjectUnit changes re-derive the CovIncrement units. Deserialization does the same, so
-        ''' the units match the loaded value.
+        ''' ObjectUnit changes update the CovIncrement units. Deserialization does the same, so a
+        ''' loaded increment has no units either.
         ''' </summary>
         Protected Overrides Sub OnResourcePropertyChanged(ByVal e As ResourcePropertyChangedEventArgs)
             MyBase.OnResourcePropertyChanged(e)
@@ -239,15 +239,11 @@ Namespace Configuration.Bacnet
         End Sub
 
         ''' <summary>
-        ''' A value equal to UNITS_NO_UNITS clears the base units; any other value is looked up as
-        ''' an engineering unit. The change notification follows, so listeners see the new units.
+        ''' ObjectUnit holds a state-text enumeration key, not an engineering unit, so the base
+        ''' units are cleared. The change notification follows, so listeners see the new units.
         ''' </summary>
         Private Sub UpdateCovIncrementUnit()
-            If Me.ObjectUnit.Value = EngineeringUnits.UNITS_NO_UNITS Then
-                Me.CovIncrement.SetBaseUnits(Nothing)
-            Else
-                Me.CovIncrement.SetBaseUnits(UnitsManager.GetUnit(CType(Me.ObjectUnit.Value, EngineeringUnits)))
-            End If
+            Me.CovIncrement.SetBaseUnits(Nothing)
             Me.CovIncrement.NotifyValueChanged(Me.CovIncrement, Nothing)
         End Sub
 
