@@ -21,7 +21,7 @@ Imports Braretix.Plugin
 ''' GFX's main window (038) on the BCP stand-in's Controller1 (BACnet platform, 032's "Controller" device template):
 ''' a program is built and its blocks' resources are configured in the controller; the Resources Viewer's BACnet
 ''' viewers open the resource tree, whose analog values are added, renamed, given a default and deleted, and the
-''' saved project holds them.
+''' saved project holds them. A light and sunblind input's state texts leave its object's COV increment without units.
 ''' </summary>
 Public Class BacnetControllerTests
 
@@ -118,6 +118,24 @@ Public Class BacnetControllerTests
                 Assert.Equal(BacnetRecipientAddressType.IP, recipient.Recipient.Value.AddressType.Value)
                 destination.Recipient.MacAddressLength.Value = 1
                 Assert.Equal(BacnetRecipientAddressType.MSTP, recipient.Recipient.Value.AddressType.Value)
+                Assert.Empty(dialogs)
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub ALightAndSunblindInputsStateTextLeavesItsObjectsCovIncrementWithoutUnits()
+        WithGfxOnController1(
+            Sub(app, dialogs)
+                Dim project = app.ProjectManager.Project
+                Dim input = CType(project.DevicePlatform.CreateResource(GetType(BacnetLightAndSunblindModuleInputResource), 0), BacnetLightAndSunblindModuleInputResource)
+                project.ResourceManager.AddResourceInfo(input)
+                Dim inputObject = input.GetObjectResource()
+
+                ' The input's format chosen as the state texts of key 3, which its object holds as its enumeration.
+                input.ResourceFormat = New EnumFormat("ST", "3")
+
+                Assert.Equal(3.0, CDbl(inputObject.ObjectUnit.Value))
+                Assert.Null(inputObject.CovIncrement.BaseUnits)
                 Assert.Empty(dialogs)
             End Sub)
     End Sub
