@@ -305,6 +305,8 @@ Namespace Configuration.Bacnet.ViewModel
                 AddViewModelPropertyWithReference(objectResource.CovPeriod, New PropertyWithUnits(Of Integer)(Me, "CovPeriod", Units.UnitsManager.GetUnit(Units.EngineeringUnits.SECONDS)))
                 AddViewModelPropertyWithReference(objectResource.CovIncrement, New PropertyWithUnits(Of Single)(Me, "CovIncrement"))
                 AddViewModelPropertyWithReference(objectResource.ObjectUnit, New GenericProperty(Of Units.EngineeringUnits)(Me, "ObjectUnit"))
+                ' The output type, which ObjectType and the report read, is the owning light output's.
+                AddViewModelPropertyWithReference(CType(objectResource.GetRelationsAsTarget(GetType(BacnetLightOutputResource))(0).FromResource, BacnetLightOutputResource).OutputType, New GenericProperty(Of LightAndSunblindOutputType)(Me, "OutputType"))
 
 
             Else
