@@ -21,7 +21,8 @@ Imports Braretix.Plugin
 ''' GFX's main window (038) on the BCP stand-in's Controller1 (BACnet platform, 032's "Controller" device template):
 ''' a program is built and its blocks' resources are configured in the controller; the Resources Viewer's BACnet
 ''' viewers open the resource tree, whose analog values are added, renamed, given a default and deleted, and the
-''' saved project holds them. A light and sunblind input's state texts leave its object's COV increment without units.
+''' saved project holds them. A light and sunblind input's state texts leave its object's COV increment without units,
+''' and a light output's object shows the object type of its output.
 ''' </summary>
 Public Class BacnetControllerTests
 
@@ -136,6 +137,23 @@ Public Class BacnetControllerTests
 
                 Assert.Equal(3.0, CDbl(inputObject.ObjectUnit.Value))
                 Assert.Null(inputObject.CovIncrement.BaseUnits)
+                Assert.Empty(dialogs)
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub ALightOutputsObjectShowsTheObjectTypeOfItsOutput()
+        WithGfxOnController1(
+            Sub(app, dialogs)
+                Dim project = app.ProjectManager.Project
+                Dim output = CType(project.DevicePlatform.CreateResource(GetType(BacnetLightOutputResource), 0), BacnetLightOutputResource)
+                project.ResourceManager.AddResourceInfo(output)
+                output.OutputType.Value = Braretix.Gpl.Model.Configuration.Common.LightAndSunblindOutputType.Light230V
+
+                ' The object's view model, as the BACnet objects' tree shows it.
+                Dim view = CType(project.ViewModelManager.GetViewModelObject(output.GetObjectResource()), BacnetLightOutputResourceViewModel)
+
+                Assert.Equal(ObjectType.BinaryOutput, view.BacnetObjectTypeProperty.Value)
                 Assert.Empty(dialogs)
             End Sub)
     End Sub
