@@ -93,9 +93,9 @@ Namespace Configuration.NeuronChip
             End Get
             Set(value As TypeFormatInfo)
                 m_Format = value
+                If m_Format Is Nothing Then Return
                 ' Only these three format names change the flow unit, compared ignoring case. Any
-                ' other name leaves m_FlowUnit unchanged. The value must not be Nothing, because
-                ' FormatName is read at once.
+                ' other name, or Nothing, leaves m_FlowUnit unchanged.
                 If String.Equals(m_Format.FormatName, "SNVT_flow#SI", StringComparison.InvariantCultureIgnoreCase) Then
                     m_FlowUnit.Value = FlowUnits.LS
                 ElseIf String.Equals(m_Format.FormatName, "SNVT_flow#US", StringComparison.InvariantCultureIgnoreCase) Then
