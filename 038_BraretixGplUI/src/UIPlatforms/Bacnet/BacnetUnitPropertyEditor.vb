@@ -158,10 +158,10 @@ Public Partial Class BacnetUnitPropertyEditor
         ' The tree is resized on every opening so it always matches the editor width.
         m_UnitTreeView.Width = EditingControlWidth
 
-        ' An existing unit selection is reused; otherwise the bound unit is looked up by the ID
-        ' key set when the tree was built.
+        ' An existing selection of the current unit is reused; otherwise the bound unit is looked
+        ' up by the ID key set when the tree was built.
         If m_UnitTreeView.SelectedNodes.Count > 0 AndAlso _
-            TypeOf m_UnitTreeView.SelectedNodes(0).Tag Is Unit Then
+            m_UnitTreeView.SelectedNodes(0).Tag Is m_SelectedUnit Then
             m_UnitTreeView.SelectedNodes(0).BringIntoView()
         ElseIf m_SelectedUnit IsNot Nothing Then
             BringUnitInView(m_SelectedUnit)
