@@ -137,9 +137,9 @@ Partial Public Class ShortStackUnitPropertyEditor
     Protected Sub BeforeEditorButtonDropDown(sender As System.Object, e As Infragistics.Win.UltraWinEditors.BeforeEditorButtonDropDownEventArgs) Handles m_UltraComboEditor.BeforeEditorButtonDropDown
         'Update the size of the tree control according to the size of the combo. 
         m_UnitTreeView.Width = EditingControlWidth
-        ' An already selected unit node is just scrolled to. Otherwise the node for the current
-        ' unit is selected and scrolled to.
-        If m_UnitTreeView.SelectedNodes.Count > 0 AndAlso TypeOf (m_UnitTreeView.SelectedNodes.Item(0).Tag) Is Unit Then
+        ' An already selected node of the current unit is just scrolled to. Otherwise the node for
+        ' the current unit is selected and scrolled to.
+        If m_UnitTreeView.SelectedNodes.Count > 0 AndAlso m_UnitTreeView.SelectedNodes.Item(0).Tag Is m_SelectedUnit Then
             m_UnitTreeView.SelectedNodes.Item(0).BringIntoView()
         Else
             If m_SelectedUnit IsNot Nothing Then
