@@ -68,6 +68,29 @@ Public Class BacnetConfiguratorTests
     End Sub
 
     <Fact>
+    Public Sub OpeningTheUnitsAfterAnotherUnitIsLoadedSelectsTheLoadedUnit()
+        Dim owner As New Component("Sensor")
+        Dim unitId As New GenericProperty(Of Integer)(owner, "ObjectUnit", EngineeringUnits.DegreesCelsius)
+        owner.AddProperty(unitId)
+        Using form As New Form()
+            Dim editor As New DroppingUnitEditor()
+            form.Controls.Add(editor)
+            form.Show()
+            editor.BoundProperty = unitId
+            Application.DoEvents()
+            editor.OpenDropDown()
+
+            ' The unit changed outside the editor, as by another editor of the same property.
+            unitId.Value = EngineeringUnits.DegreesFahrenheit
+            Application.DoEvents()
+            editor.OpenDropDown()
+            Dim tree = CType(CType(CType(editor.GetActiveControl(), UltraComboEditor).ButtonsRight(0), DropDownEditorButton).Control, Infragistics.Win.UltraWinTree.UltraTree)
+            Assert.Equal("Degrees Fahrenheit", editor.SelectedUnit.Name)
+            Assert.Same(editor.SelectedUnit, tree.SelectedNodes(0).Tag)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub TheComSensorsMacAddressSceneOpensOnTheDisplayAndEditPage()
         Dim port As Integer
         Dim standIn = StartBcpStandIn(port)
