@@ -53,6 +53,23 @@ Public Module DisplayableObjects
     End Function
 End Module
 
+''' <summary>Programs too large for a device's code file: a long chain of additions, little RAM and much code.</summary>
+Public Module LongPrograms
+    ''' <summary>Adds to the sheet a chain of count Add blocks from the first output, each with a constant, and gives the last output.</summary>
+    Public Function AddChainOfAdditions(sheet As Braretix.Gpl.Model.DrawingDocument, first As Braretix.Gpl.Model.Shapes.Blocks.IOutputPort, count As Integer) As Braretix.Gpl.Model.Shapes.Blocks.IOutputPort
+        Dim previous = first
+        For i = 1 To count
+            Dim constant As New Braretix.Gpl.Model.Shapes.Blocks.InternalConstantNumeric(i), add As New Braretix.Gpl.Model.Shapes.Blocks.Add()
+            sheet.Shapes.Add(constant)
+            sheet.Shapes.Add(add)
+            Braretix.Gpl.Model.Shapes.Blocks.Block.CreateLink(previous, add.InputPorts("Input1"))
+            Braretix.Gpl.Model.Shapes.Blocks.Block.CreateLink(constant.OutputPorts(0), add.InputPorts("Input2"))
+            previous = add.OutputPorts(0)
+        Next
+        Return previous
+    End Function
+End Module
+
 ''' <summary>Local servers the tests start: a free port for them, and the BCP stand-in (stubs/BcpServer) on one.</summary>
 Public Module LocalServers
     ''' <summary>A local TCP port no listener holds now.</summary>

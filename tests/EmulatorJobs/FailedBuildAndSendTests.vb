@@ -55,19 +55,12 @@ Public Class FailedBuildAndSendTests
                 project.SetDevicePlatform(platform)
                 Dim sheet As New DrawingDocument("Main")
                 project.Documents.Add(sheet)
-                ' A long chain of additions into an analog value: little RAM, much code.
-                Dim previous As IOutputPort = Nothing
-                For i = 1 To 700
-                    Dim constant As New InternalConstantNumeric(i), add As New Add()
-                    sheet.Shapes.Add(constant)
-                    sheet.Shapes.Add(add)
-                    Block.CreateLink(If(previous, CType(constant.OutputPorts(0), IOutputPort)), CType(add.InputPorts("Input1"), IInputPort))
-                    Block.CreateLink(CType(constant.OutputPorts(0), IOutputPort), CType(add.InputPorts("Input2"), IInputPort))
-                    previous = CType(add.OutputPorts(0), IOutputPort)
-                Next
+                Dim start As New InternalConstantNumeric(0)
+                sheet.Shapes.Add(start)
+                Dim last = AddChainOfAdditions(sheet, start.OutputPorts(0), 700)
                 Dim analogValue As New Braretix.Gpl.Model.Shapes.Blocks.Bacnet.BacnetAnalogValue()
                 sheet.Shapes.Add(analogValue)
-                Block.CreateLink(previous, CType(analogValue.InputPorts("Input"), IInputPort))
+                Block.CreateLink(last, CType(analogValue.InputPorts("Input"), IInputPort))
                 Dim compiler = platform.CreateCompiler()
                 compiler.CompileProject(project)
                 Assert.True(compiler.Output.CompilationSucceeded, String.Join(Environment.NewLine, compiler.Output.Errors.Select(Function(e) e.Message)))

@@ -63,17 +63,7 @@ Public Class GfxLonBuildTests
                 Dim input As New Braretix.Gpl.Model.Shapes.Blocks.ShortStack.ShortStackNetworkVariableInput(), output As New Braretix.Gpl.Model.Shapes.Blocks.ShortStack.ShortStackNetworkVariableOutput()
                 sheet.Shapes.Add(input)
                 sheet.Shapes.Add(output)
-                ' A long chain of additions: little RAM, much code.
-                Dim previous = input.OutputPorts(0)
-                For i = 1 To 700
-                    Dim constant As New Braretix.Gpl.Model.Shapes.Blocks.InternalConstantNumeric(i), add As New Braretix.Gpl.Model.Shapes.Blocks.Add()
-                    sheet.Shapes.Add(constant)
-                    sheet.Shapes.Add(add)
-                    Braretix.Gpl.Model.Shapes.Blocks.Block.CreateLink(previous, add.InputPorts("Input1"))
-                    Braretix.Gpl.Model.Shapes.Blocks.Block.CreateLink(constant.OutputPorts(0), add.InputPorts("Input2"))
-                    previous = add.OutputPorts(0)
-                Next
-                Braretix.Gpl.Model.Shapes.Blocks.Block.CreateLink(previous, output.InputPorts(0))
+                Braretix.Gpl.Model.Shapes.Blocks.Block.CreateLink(AddChainOfAdditions(sheet, input.OutputPorts(0), 700), output.InputPorts(0))
                 Assert.False(app.CompileProject(True, False, True))
                 Dim compiler = app.DevicePlatform.Compiler
                 Assert.True(compiler.Output.CompilationSucceeded)
